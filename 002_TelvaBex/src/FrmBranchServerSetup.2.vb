@@ -1,0 +1,67 @@
+#Region "Imports"
+
+Imports System.ComponentModel
+Imports System.Data.Common
+Imports System.IO
+Imports System.Resources
+Imports System.Text
+Imports DevExpress.Utils.Svg
+Imports DevExpress.XtraEditors
+Imports DevExpress.XtraEditors.Controls
+Imports DevExpress.XtraTab
+
+Imports Microsoft
+
+#End Region
+
+Partial Public Class FrmBranchServerSetup
+    Inherits DevExpress.XtraEditors.XtraForm
+
+#Region "Controls"
+
+#End Region
+
+#Region "Svg Loading"
+
+    ''' <summary>
+    ''' Reads the SVG markup stored as a string resource and parses it from its UTF-8 bytes. A
+    ''' missing key gives Nothing, which makes the UTF-8 conversion throw. A resource that is not a
+    ''' string makes GetString throw. Because the function is Shared, it needs no form instance and
+    ''' can run before the controls exist.
+    ''' </summary>
+    Private Shared Function LoadSvg(ByVal resources As ComponentResourceManager,
+                             ByVal key As String) As SvgImage
+        ' Resources.resx ma`lumotlarini olish
+        Dim svgContent As String = resources.GetString(key)
+
+        ' Byte massiviga aylantiring va SvgImage ni yuklang
+        Return SvgImage.FromStream(New MemoryStream(Encoding.UTF8.GetBytes(svgContent)))
+    End Function
+
+#End Region
+
+#Region "Variables"
+
+    ''' <summary>
+    ''' Only code in the same assembly can set these Friend members, and each stays Nothing until
+    ''' something assigns it.
+    ''' </summary>
+    Friend Property ElevatedRunner As IVelratoBranchElevatedRunner
+    Friend Property TestTargetDatabase As String
+    Friend Property TestRegistryDatabase As String
+    Friend Property TestWorkFolder As String
+    Friend Property TestLoginName As String
+    ''' <summary>
+    ''' The form does not choose the meaning of the Boolean argument or the Integer result. Whoever
+    ''' supplies the delegate fixes it.
+    ''' </summary>
+    Friend Property MainDeviceInstaller As Func(Of Boolean, Integer)
+    Friend Property ServiceStateReader As Func(Of VelratoServiceInstaller.ServiceState)
+    Friend Property ServiceElevatedRunner As Func(Of String, String, Integer)
+    Friend Property MainDeviceMarkReader As Func(Of Boolean)
+    Friend Property MainDeviceKeeper As Action
+    Friend Property BranchOnlyMarkReader As Func(Of Boolean)
+
+#End Region
+
+End Class

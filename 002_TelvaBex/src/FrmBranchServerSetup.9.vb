@@ -1,0 +1,95 @@
+Partial Public Class FrmBranchServerSetup
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Partial Friend NotInheritable Class fba
+        Public ateg As SilaBranchLocalProfile
+        Public atek As SilaBranchLocalCopyEntry
+        Public atel As Func(Of String, SilaBranchCompanyLinkResult)
+        Public atem As String
+        Public aten As FrmBranchServerSetup.fay
+
+        ''' <summary>
+        ''' Has no catch, so a failure in any step reaches the caller. True is returned only when
+        ''' all three steps complete.
+        ''' </summary>
+        Friend Function ater(report As Action(Of String)) As Boolean
+            aten.atea.ProfileSaver.Invoke(ateg, aten.atdv)
+            aten.atea.RegistryWriter.Invoke(aten.atdz, atek)
+            ' Runs only after the profile and the registry entry have both been written, so the
+            ' reset marker is not cleared if either write throws.
+            SilaBranchReset.ClearTombstone(ateg.CompanyDatabase)
+            Return True
+        End Function
+
+        Friend Function ates(report As Action(Of String)) As SilaBranchCompanyLinkResult
+            Try
+                Return atel.Invoke(atem)
+            Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
+                ' A failed link call becomes a "failed" status with an empty line instead of an
+                ' exception.
+                Return New SilaBranchCompanyLinkResult With {.Status = "failed", .Line = String.Empty}
+            End Try
+        End Function
+    End Class
+
+    Friend NotInheritable Class fbb
+        Public atet As SilaBranchLocalProfile
+        Public ateu As Func(Of String, Boolean)
+        Public atev As String
+        Public atew As Func(Of String, Integer, Integer)
+        Public atex As String
+        Public atey As Integer
+        Public atez As Action(Of String)
+        Public atfa As Func(Of Integer)
+
+        Friend Function atfb(report As Action(Of String)) As Tuple(Of Boolean, String)
+            Try
+                Dim safety As SilaBranchRefreshSafety = SilaBranchSeedService.ReadRefreshSafety(atet.ConnectionString(15))
+                Return Tuple.Create(safety.Safe, If(safety.Sentence, String.Empty))
+            Catch exSql As SqlClient.SqlException When exSql.Number = 4060
+                Return Tuple.Create(True, String.Empty)
+            Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
+                Return Tuple.Create(False, "تعذر التأكد من أن كل مستندات الفرع وصلت إلى الشركة. شغّل النسخة المحلية وأرسل ما بقي ثم أعد المحاولة.")
+            End Try
+        End Function
+
+        Friend Function atfc(report As Action(Of String)) As Boolean
+            Try
+                Return ateu.Invoke(atev)
+            Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' Has no catch. The second call runs only after the first returns.
+        ''' </summary>
+        Friend Function atfd(report As Action(Of String)) As Boolean
+            atew.Invoke(atex, atey)
+            atez.Invoke(atev)
+            Return True
+        End Function
+
+        Friend Function atfe(report As Action(Of String)) As Integer
+            Try
+                Return atfa.Invoke()
+            Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
+                ' Returns -1 when the call throws.
+                Return -1
+            End Try
+        End Function
+    End Class
+
+    Friend NotInheritable Class fbc
+        Public atff As SilaBranchResetOptions
+
+        Friend Function atfg(report As Action(Of String)) As List(Of SilaBranchResetItem)
+            Return SilaBranchReset.Inventory(atff)
+        End Function
+
+        Friend Function atfh(report As Action(Of String)) As SilaBranchResetResult
+            Return SilaBranchReset.Apply(atff, report)
+        End Function
+    End Class
+
+End Class

@@ -1,0 +1,102 @@
+Imports System.Threading.Tasks
+Imports DevExpress.Printing.Core
+Imports DevExpress.Spreadsheet
+Imports DevExpress.Utils
+Imports DevExpress.XtraBars
+Imports DevExpress.XtraEditors
+Imports DevExpress.XtraGrid
+Imports DevExpress.XtraGrid.Columns
+Imports DevExpress.XtraGrid.Views.Base
+Imports DevExpress.XtraGrid.Views.Grid
+Imports DevExpress.XtraGrid.Views.BandedGrid
+Imports DevExpress.XtraLayout
+Partial Public Class FrmCrmCustomerFile
+    Inherits XtraForm
+
+    Private Async Sub OpenFile()
+        StatusLabel.Text = "يُجهّز ملف العميل..."
+        Try
+            Await Task.Run(AddressOf FetchFile)
+            ' The form may be closed while FetchFile runs on the worker thread, and its controls
+            ' must not be touched after that.
+            If IsDisposed Then Return
+            ApplyFile()
+            EnsureTabLoaded(Tabs.SelectedTabPage)
+
+            ' Not awaited, so the file is shown before the archive and balance counters arrive.
+            LoadCountersAsync()
+        Catch ex As Exception
+            If IsDisposed Then Return
+            StatusLabel.Text = ex.Message
+            FrmSilaErrorDetails.ShowFailureWithSeverity("تعذر إكمال العملية. أعد قراءة السجل ثم راجع البيانات.", ex, "FrmCrmCustomerFile", Me, ex.Message, MessageBoxIcon.Hand, "")
+        Finally
+            ' Set on failure too, so the first load counts as done either way.
+            firstLoadDone = True
+        End Try
+    End Sub
+    Private Async Sub LoadCountersAsync()
+        ' An ID of zero or less means there is no client to count or balance.
+        If service.ID <= 0 Then
+            HideBalance()
+            Return
+        End If
+
+        ' Captured once so both background queries use the same client even if service.ID changes
+        ' meanwhile.
+        Dim clientId = service.ID
+
+        ' عدّاد الأرشيف
+        Dim archiveCount = Await Task.Run(Function() SilaArchiveLauncher.Count(55555555L, clientId, "party"))
+        OnUi(Sub()
+                 ' The form may have closed during the count query.
+                 If Not IsDisposed Then
+
+                     BtnArchive.Text = SilaArchiveLauncher.CaptionWithCount(archiveCount)
+
+                 End If
+             End Sub)
+
+        ' رصيد العميل
+        Try
+
+            ' عدّاد الأرصدة
+            Dim BalanceTable = Await Task.Run(Function() SilaCrmDesktop.FinancialSummary(service, "Party", clientId))
+            OnUi(Sub() ShowBalance(BalanceTable))
+        Catch
+            OnUi(Sub() HideBalance())
+            ' الرصيد هو سند تشغيلي، لا يجب أن يُسقط الملف لو تعذّر احتسابه
+        End Try
+
+    End Sub
+    Private Sub ShowNavMenu(sender As Object, location As Point)
+        Dim menu As New ContextMenuStrip()
+        Dim mi As SilaMenuItem
+        menu.ImageScalingSize = New Size(24, 24)
+        menu.Font = New Font("Tajawal", 11)
+
+        mi = menu.AddItem("الانتقال إلى حساب العميل", My.Resources.money_bag, Sub()
+                                                                                  FrmArTransactions.ShowSingleton(service,
+                                                                                      CrmClient.AccWalAct,
+                                                                                      CrmClient.AccWalFin)
+                                                                              End Sub)
+        mi.DropDown.ImageScalingSize = New Size(32, 32)
+        mi.DropDown.Font = menu.Font
+
+        mi = menu.AddItem("الانتقال إلى  فهرس العملاء", My.Resources.client_list, Sub()
+                                                                                      FrmCrmClients.ShowSingleton(service, CrmClient.PartyCode)
+                                                                                  End Sub)
+
+        mi.DropDown.ImageScalingSize = New Size(32, 32)
+        mi.DropDown.Font = menu.Font
+        mi = menu.AddItem("الانتقال إلى جدول الانتاج", My.Resources.list, Sub()
+                                                                              FrmCrmSalesInvoices.ShowSingleton(service, CrmClient.PartyCode)
+                                                                          End Sub)
+
+        mi.DropDown.ImageScalingSize = New Size(32, 32)
+        mi.DropDown.Font = menu.Font
+        ' Disposal is posted rather than done inside Closed, so the menu is not torn down while
+        ' its own event is still running.
+        AddHandler menu.Closed, Sub(s, e) BeginInvoke(Sub() menu.Dispose())
+        menu.Show(sender, 60, 0)
+    End Sub
+End Class

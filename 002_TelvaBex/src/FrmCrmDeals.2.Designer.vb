@@ -1,0 +1,49 @@
+Partial Class FrmCrmDeals
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents HeaderLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DescriptionLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents Toolbar As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents BtnNewDeal As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SearchEdit As DevExpress.XtraEditors.ButtonEdit
+    Friend WithEvents BtnFilters As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents ViewBoard As DevExpress.XtraEditors.CheckButton
+    Friend WithEvents ViewList As DevExpress.XtraEditors.CheckButton
+    Friend WithEvents ViewAnalysis As DevExpress.XtraEditors.CheckButton
+    Friend WithEvents BtnRefresh As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnExport As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents Filters As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents OwnerFilter As DevExpress.XtraEditors.LookUpEdit
+    Friend WithEvents SourceFilter As DevExpress.XtraEditors.LookUpEdit
+    Friend WithEvents TagFilter As DevExpress.XtraEditors.LookUpEdit
+    Friend WithEvents NoNextCheck As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents SavedFilterCombo As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents SaveFilterButton As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents DeleteFilterButton As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents ClearFilterButton As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents Details As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents DetailsLayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents DetailsClose As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents DetailTitle As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DetailCustomer As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DetailStageCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DetailStage As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DetailValueCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DetailValue As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DetailOwnerCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DetailOwner As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DetailNextCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DetailNext As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DetailTagCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DetailTag As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnOpen As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnFollowup As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnAssign As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnFile As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnQuotation As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents Tabs As DevExpress.XtraTab.XtraTabControl
+    Friend WithEvents BoardPage As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents Board As UcCrmDealBoard
+    Friend WithEvents ListPage As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents DealsGrid As DevExpress.XtraGrid.GridControl
+End Class

@@ -1,0 +1,4 @@
+Partial Class FrmCrmToday
+    Inherits DevExpress.XtraEditors.XtraForm
+
+End Class

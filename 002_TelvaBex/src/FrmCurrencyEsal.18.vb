@@ -1,0 +1,18 @@
+Partial Public Class FrmCurrencyEsal
+    Inherits DevExpress.XtraEditors.XtraForm
+
+
+    ''' <summary>
+    ''' Async Sub exceptions cannot reach callers, so failures are caught here.
+    ''' </summary>
+    Private Async Sub ApproveThenPrint()
+        Try
+            ' A False result skips printing.
+            If Not Await SilaReceiptLifecycle.ApproveBeforePrintAsync(Me, Function() QaidCostCenterID(), Function() QaidTreeCostID, Function() IsDebitPositive) Then Return
+            PrintAfterShortcut()
+        Catch ex As Exception
+            FrmSilaErrorDetails.ShowFailure("تعذر اعتماد الإذن وطباعته.", ex, "FrmCurrencyEsal.ApproveThenPrint", Me, "", "")
+        End Try
+    End Sub
+
+End Class

@@ -1,0 +1,54 @@
+Partial Class FrmCurrencyEsal
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents LabelControl4 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GroupDefultCurrQema As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents EsalAlQema_da As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colCurrName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCurrMelsavel As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents ChHideTreeMelsavel_da As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents LabelControl10 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DocumentNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnPrev As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnNext As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSearchEsal As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnKashfHesab_da As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnKashfHesab_ma As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents GroupInVisibleField As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ShiftID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DocumentWait As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents MobileNo As System.Windows.Forms.Label
+    Friend WithEvents QaidNote As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DocumentType As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DocumentID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents Del As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SaveUser As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SaveDate As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DonDocumentLable As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents DeletedDocumentLable As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnArsheef As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnPrint As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnNew As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnDelete As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSave As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SumCurrCost_da As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents CurrCost_da As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl6 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LblCurrNameQema As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl16 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl15 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl11 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ChHideTreeMelsavel_ma As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents LabelControl12 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GridControl2 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView2 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents GridColumn1 As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents GridColumn2 As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents AlqemaText_ma As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents CurrCost_ma As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl14 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GroupControl2 As DevExpress.XtraEditors.GroupControl
+End Class

@@ -1,0 +1,55 @@
+Partial Class FrmDoctorCard
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents BtnCompleteEncounter As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnNewProgress As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnPrintMenu As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnReturnToPatients As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents WorklistPanel As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents FilterGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents HomeFilterGrid As TableLayoutPanel
+    Friend WithEvents WorkClinicLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents EiadaName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents DoctorLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DocName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents WorkDateLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents WorklistDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents WorkPeriodLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents WorklistPeriod As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents WorkStatusLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents WorkStatusFilter As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents WorkSearchLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents WorklistSearch As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents WorklistTabs As DevExpress.XtraTab.XtraTabControl
+    Friend WithEvents TabDailyWorklist As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents TabOpenAdmissions As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents TabDepartmentInbox As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents DailyGrid As DevExpress.XtraGrid.GridControl
+    Friend WithEvents DailyView As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents AdmissionGrid As DevExpress.XtraGrid.GridControl
+    Friend WithEvents AdmissionView As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents DepartmentInbox As UcMedicalServiceInbox
+    Friend WithEvents WorklistStatus As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents colDailyViewPatient As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDailyViewSickNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDailyViewClinic As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDailyViewDoctor As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDailyViewVisit As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDailyViewSaveDate As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDailyViewSaveTime As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDailyViewWorkStatus As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colAdmissionViewPatient As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colAdmissionViewSickNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colAdmissionViewEnterNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colAdmissionViewRoom As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colAdmissionViewDoctor As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colAdmissionViewDate As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colAdmissionViewTime As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colAdmissionViewRoomNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colAdmissionViewBedNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colAdmissionViewLastFollowUp As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDailyViewDone As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents WorklistSearchTimer As System.Windows.Forms.Timer
+    Friend WithEvents PatientPanel As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents PatientHeaderPanel As DevExpress.XtraEditors.PanelControl
+End Class

@@ -1,0 +1,1545 @@
+Partial Class FrmDoctorMelsavel
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    'ملاحظة: الإجراء التالي مطلوب بواسطة Windows Form Designer
+    'يمكن تعديله باستخدام Windows Form Designer.  
+    'لا تقم بتعديله باستخدام محرر التعليمات البرمجية.
+    <System.Diagnostics.DebuggerStepThrough()>
+    Private Sub InitializeComponent()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FrmDoctorMelsavel))
+        Me.SideFill = New DevExpress.XtraEditors.SidePanel()
+        Me.GridControl1 = New DevExpress.XtraGrid.GridControl()
+        Me.GridView1 = New DevExpress.XtraGrid.Views.Grid.GridView()
+        Me.G_IDNumber = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.colSaveDate = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.G_DayName = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.G_visit_fatra = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.colEiadaName = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.G__doc_name = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.G_alsafy = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.alkhasm = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.G_fat_info = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.SideRight = New DevExpress.XtraEditors.SidePanel()
+        Me.SideLeft = New DevExpress.XtraEditors.SidePanel()
+        Me.SideTop = New DevExpress.XtraEditors.SidePanel()
+        Me.Group_1 = New DevExpress.XtraEditors.GroupControl()
+        Me.Ch_show_sum = New DevExpress.XtraEditors.CheckEdit()
+        Me.LabelControl9 = New DevExpress.XtraEditors.LabelControl()
+        Me.Group_2 = New DevExpress.XtraEditors.GroupControl()
+        Me.ch_private = New DevExpress.XtraEditors.CheckEdit()
+        Me.ch_company = New DevExpress.XtraEditors.CheckEdit()
+        Me.CmbPayMethod = New DevExpress.XtraEditors.ComboBoxEdit()
+        Me.LblPayMethod = New DevExpress.XtraEditors.LabelControl()
+        Me.CmbAlfatra = New DevExpress.XtraEditors.ComboBoxEdit()
+        Me.LblAlfatra = New DevExpress.XtraEditors.LabelControl()
+        Me.EiadaTypeNo = New DevExpress.XtraEditors.TextEdit()
+        Me.LabelControl45 = New DevExpress.XtraEditors.LabelControl()
+        Me.EiadaTypeName = New DevExpress.XtraEditors.ComboBoxEdit()
+        Me.EiadaNo = New DevExpress.XtraEditors.TextEdit()
+        Me.DocNo = New DevExpress.XtraEditors.TextEdit()
+        Me.EiadaName = New DevExpress.XtraEditors.ComboBoxEdit()
+        Me.DocName = New DevExpress.XtraEditors.ComboBoxEdit()
+        Me.LabelControl16 = New DevExpress.XtraEditors.LabelControl()
+        Me.LabelControl17 = New DevExpress.XtraEditors.LabelControl()
+        Me.BtnSearchTreeCost = New DevExpress.XtraEditors.SimpleButton()
+        Me.TreeCostID = New DevExpress.XtraEditors.TextEdit()
+        Me.TreeCostName = New DevExpress.XtraEditors.TextEdit()
+        Me.LabelControl10 = New DevExpress.XtraEditors.LabelControl()
+        Me.LabelControl2 = New DevExpress.XtraEditors.LabelControl()
+        Me.LabelControl1 = New DevExpress.XtraEditors.LabelControl()
+        Me.ToDate = New DevExpress.XtraEditors.DateEdit()
+        Me.FromDate = New DevExpress.XtraEditors.DateEdit()
+        Me.SidePanel1 = New DevExpress.XtraEditors.SidePanel()
+        Me.PanelControl1 = New DevExpress.XtraEditors.PanelControl()
+        Me.BtnPrint = New DevExpress.XtraEditors.SimpleButton()
+        Me.BtnNew = New DevExpress.XtraEditors.SimpleButton()
+        Me.btn_Search = New DevExpress.XtraEditors.SimpleButton()
+        Me.SideFill.SuspendLayout()
+        CType(Me.GridControl1, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.GridView1, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SideTop.SuspendLayout()
+        CType(Me.Group_1, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.Group_1.SuspendLayout()
+        CType(Me.Ch_show_sum.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.Group_2, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.Group_2.SuspendLayout()
+        CType(Me.ch_private.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ch_company.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.CmbPayMethod.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.CmbAlfatra.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.EiadaTypeNo.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.EiadaTypeName.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.EiadaNo.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.DocNo.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.EiadaName.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.DocName.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.TreeCostID.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.TreeCostName.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ToDate.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ToDate.Properties.CalendarTimeProperties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.FromDate.Properties, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.FromDate.Properties.CalendarTimeProperties, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SidePanel1.SuspendLayout()
+        CType(Me.PanelControl1, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.PanelControl1.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'SideFill
+        '
+        Me.SideFill.BorderThickness = 0
+        Me.SideFill.Controls.Add(Me.GridControl1)
+        Me.SideFill.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.SideFill.Location = New System.Drawing.Point(3, 120)
+        Me.SideFill.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.SideFill.Name = "SideFill"
+        Me.SideFill.Size = New System.Drawing.Size(780, 353)
+        Me.SideFill.TabIndex = 14
+        Me.SideFill.TabStop = False
+        '
+        'GridControl1
+        '
+        Me.GridControl1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.GridControl1.EmbeddedNavigator.Appearance.Options.UseTextOptions = True
+        Me.GridControl1.EmbeddedNavigator.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridControl1.EmbeddedNavigator.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridControl1.EmbeddedNavigator.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.GridControl1.Location = New System.Drawing.Point(0, 0)
+        Me.GridControl1.MainView = Me.GridView1
+        Me.GridControl1.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.GridControl1.Name = "GridControl1"
+        Me.GridControl1.Size = New System.Drawing.Size(780, 353)
+        Me.GridControl1.TabIndex = 0
+        Me.GridControl1.TabStop = False
+        Me.GridControl1.ViewCollection.AddRange(New DevExpress.XtraGrid.Views.Base.BaseView() {Me.GridView1})
+        '
+        'GridView1
+        '
+        Me.GridView1.Appearance.Row.Options.UseTextOptions = True
+        Me.GridView1.Appearance.Row.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.Appearance.Row.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridView1.AppearancePrint.EvenRow.Options.UseFont = True
+        Me.GridView1.AppearancePrint.EvenRow.Options.UseTextOptions = True
+        Me.GridView1.AppearancePrint.EvenRow.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.AppearancePrint.EvenRow.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridView1.AppearancePrint.FilterPanel.Options.UseFont = True
+        Me.GridView1.AppearancePrint.FilterPanel.Options.UseTextOptions = True
+        Me.GridView1.AppearancePrint.FilterPanel.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.AppearancePrint.FilterPanel.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridView1.AppearancePrint.FooterPanel.Options.UseFont = True
+        Me.GridView1.AppearancePrint.FooterPanel.Options.UseTextOptions = True
+        Me.GridView1.AppearancePrint.FooterPanel.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.AppearancePrint.FooterPanel.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridView1.AppearancePrint.GroupFooter.Options.UseFont = True
+        Me.GridView1.AppearancePrint.GroupFooter.Options.UseTextOptions = True
+        Me.GridView1.AppearancePrint.GroupFooter.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.AppearancePrint.GroupFooter.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridView1.AppearancePrint.GroupRow.Options.UseFont = True
+        Me.GridView1.AppearancePrint.GroupRow.Options.UseTextOptions = True
+        Me.GridView1.AppearancePrint.GroupRow.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.AppearancePrint.GroupRow.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridView1.AppearancePrint.HeaderPanel.Options.UseFont = True
+        Me.GridView1.AppearancePrint.HeaderPanel.Options.UseTextOptions = True
+        Me.GridView1.AppearancePrint.HeaderPanel.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.AppearancePrint.HeaderPanel.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridView1.AppearancePrint.Lines.Options.UseFont = True
+        Me.GridView1.AppearancePrint.Lines.Options.UseTextOptions = True
+        Me.GridView1.AppearancePrint.Lines.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.AppearancePrint.Lines.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridView1.AppearancePrint.OddRow.Options.UseFont = True
+        Me.GridView1.AppearancePrint.OddRow.Options.UseTextOptions = True
+        Me.GridView1.AppearancePrint.OddRow.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.AppearancePrint.OddRow.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridView1.AppearancePrint.Preview.Options.UseFont = True
+        Me.GridView1.AppearancePrint.Preview.Options.UseTextOptions = True
+        Me.GridView1.AppearancePrint.Preview.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.AppearancePrint.Preview.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridView1.AppearancePrint.Row.Options.UseFont = True
+        Me.GridView1.AppearancePrint.Row.Options.UseTextOptions = True
+        Me.GridView1.AppearancePrint.Row.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.AppearancePrint.Row.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridView1.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {Me.G_IDNumber, Me.colSaveDate, Me.G_DayName, Me.G_visit_fatra, Me.colEiadaName, Me.G__doc_name, Me.G_alsafy, Me.alkhasm, Me.G_fat_info})
+        Me.GridView1.CustomizationFormBounds = New System.Drawing.Rectangle(0, 418, 0, 243)
+        Me.GridView1.DetailHeight = 267
+        Me.GridView1.FixedLineWidth = 1
+        Me.GridView1.GridControl = Me.GridControl1
+        Me.GridView1.GroupPanelText = "اسحب العنصر الذي تريد تصفية البيانات من خلاله"
+        Me.GridView1.Name = "GridView1"
+        Me.GridView1.OptionsBehavior.AllowAddRows = DevExpress.Utils.DefaultBoolean.[False]
+        Me.GridView1.OptionsBehavior.AllowDeleteRows = DevExpress.Utils.DefaultBoolean.[False]
+        Me.GridView1.OptionsBehavior.ReadOnly = True
+        Me.GridView1.OptionsPrint.EnableAppearanceEvenRow = True
+        Me.GridView1.OptionsPrint.PrintFooter = False
+        Me.GridView1.OptionsPrint.PrintGroupFooter = False
+        Me.GridView1.OptionsPrint.PrintVertLines = False
+        Me.GridView1.OptionsView.EnableAppearanceEvenRow = True
+        Me.GridView1.OptionsView.ShowAutoFilterRow = True
+        Me.GridView1.OptionsView.ShowGroupPanel = False
+        '
+        'G_IDNumber
+        '
+        Me.G_IDNumber.AppearanceCell.Options.UseTextOptions = True
+        Me.G_IDNumber.AppearanceCell.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.G_IDNumber.AppearanceCell.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.G_IDNumber.AppearanceHeader.Options.UseTextOptions = True
+        Me.G_IDNumber.AppearanceHeader.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.G_IDNumber.AppearanceHeader.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.G_IDNumber.Caption = "ت.م"
+        Me.G_IDNumber.FieldName = "IDNumber"
+        Me.G_IDNumber.Name = "G_IDNumber"
+        Me.G_IDNumber.MinWidth = 70
+        Me.G_IDNumber.OptionsColumn.AllowEdit = False
+        Me.G_IDNumber.OptionsColumn.AllowFocus = False
+        Me.G_IDNumber.Width = 35
+        '
+        'colSaveDate
+        '
+        Me.colSaveDate.AppearanceCell.Options.UseTextOptions = True
+        Me.colSaveDate.AppearanceCell.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.colSaveDate.AppearanceCell.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.colSaveDate.AppearanceHeader.Options.UseTextOptions = True
+        Me.colSaveDate.AppearanceHeader.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.colSaveDate.AppearanceHeader.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.colSaveDate.Caption = "التاريخ"
+        Me.colSaveDate.FieldName = "SaveDate"
+        Me.colSaveDate.Name = "colSaveDate"
+        Me.colSaveDate.Visible = True
+        Me.colSaveDate.VisibleIndex = 0
+        Me.colSaveDate.MinWidth = 90
+        Me.colSaveDate.Width = 130
+        Me.colSaveDate.OptionsColumn.AllowEdit = False
+        Me.colSaveDate.OptionsColumn.AllowFocus = False
+        '
+        'G_DayName
+        '
+        Me.G_DayName.AppearanceCell.Options.UseTextOptions = True
+        Me.G_DayName.AppearanceCell.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.G_DayName.AppearanceCell.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.G_DayName.AppearanceHeader.Options.UseTextOptions = True
+        Me.G_DayName.AppearanceHeader.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.G_DayName.AppearanceHeader.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.G_DayName.Caption = "اليوم"
+        Me.G_DayName.FieldName = "DayName"
+        Me.G_DayName.Name = "G_DayName"
+        Me.G_DayName.Visible = True
+        Me.G_DayName.VisibleIndex = 1
+        Me.G_DayName.MinWidth = 90
+        Me.G_DayName.Width = 130
+        Me.G_DayName.OptionsColumn.AllowEdit = False
+        Me.G_DayName.OptionsColumn.AllowFocus = False
+        '
+        'G_visit_fatra
+        '
+        Me.G_visit_fatra.AppearanceCell.Options.UseTextOptions = True
+        Me.G_visit_fatra.AppearanceCell.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.G_visit_fatra.AppearanceCell.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.G_visit_fatra.AppearanceHeader.Options.UseTextOptions = True
+        Me.G_visit_fatra.AppearanceHeader.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.G_visit_fatra.AppearanceHeader.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.G_visit_fatra.Caption = "الفترة"
+        Me.G_visit_fatra.FieldName = "VisitFatra"
+        Me.G_visit_fatra.Name = "G_visit_fatra"
+        Me.G_visit_fatra.Visible = True
+        Me.G_visit_fatra.VisibleIndex = 2
+        Me.G_visit_fatra.MinWidth = 90
+        Me.G_visit_fatra.Width = 130
+        Me.G_visit_fatra.OptionsColumn.AllowEdit = False
+        Me.G_visit_fatra.OptionsColumn.AllowFocus = False
+        '
+        'colEiadaName
+        '
+        Me.colEiadaName.AppearanceCell.Options.UseTextOptions = True
+        Me.colEiadaName.AppearanceCell.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.colEiadaName.AppearanceCell.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.colEiadaName.AppearanceHeader.Options.UseTextOptions = True
+        Me.colEiadaName.AppearanceHeader.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.colEiadaName.AppearanceHeader.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.colEiadaName.Caption = "اسم القسم"
+        Me.colEiadaName.FieldName = "EiadaName"
+        Me.colEiadaName.Name = "colEiadaName"
+        Me.colEiadaName.Visible = True
+        Me.colEiadaName.VisibleIndex = 3
+        Me.colEiadaName.MinWidth = 90
+        Me.colEiadaName.Width = 169
+        Me.colEiadaName.OptionsColumn.AllowFocus = False
+        Me.colEiadaName.OptionsColumn.ReadOnly = True
+        '
+        'G__doc_name
+        '
+        Me.G__doc_name.AppearanceCell.Options.UseTextOptions = True
+        Me.G__doc_name.AppearanceCell.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.G__doc_name.AppearanceCell.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.G__doc_name.AppearanceHeader.Options.UseTextOptions = True
+        Me.G__doc_name.AppearanceHeader.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.G__doc_name.AppearanceHeader.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.G__doc_name.Caption = "اسم الطبيب"
+        Me.G__doc_name.FieldName = "DocName"
+        Me.G__doc_name.Name = "G__doc_name"
+        Me.G__doc_name.Visible = True
+        Me.G__doc_name.VisibleIndex = 4
+        Me.G__doc_name.MinWidth = 90
+        Me.G__doc_name.Width = 255
+        Me.G__doc_name.OptionsColumn.AllowEdit = False
+        Me.G__doc_name.OptionsColumn.AllowFocus = False
+        '
+        'G_alsafy
+        '
+        Me.G_alsafy.AppearanceCell.Options.UseTextOptions = True
+        Me.G_alsafy.AppearanceCell.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.G_alsafy.AppearanceCell.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.G_alsafy.AppearanceHeader.Options.UseTextOptions = True
+        Me.G_alsafy.AppearanceHeader.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.G_alsafy.AppearanceHeader.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.G_alsafy.Caption = "صافي الإيراد"
+        Me.G_alsafy.FieldName = "Alsafy"
+        Me.G_alsafy.Name = "G_alsafy"
+        Me.G_alsafy.Visible = True
+        Me.G_alsafy.VisibleIndex = 5
+        Me.G_alsafy.MinWidth = 90
+        Me.G_alsafy.Width = 139
+        Me.G_alsafy.OptionsColumn.AllowEdit = False
+        Me.G_alsafy.OptionsColumn.AllowFocus = False
+        '
+        'alkhasm
+        '
+        Me.alkhasm.Caption = "الخصم"
+        Me.alkhasm.FieldName = "Alkhasm"
+        Me.alkhasm.MinWidth = 17
+        Me.alkhasm.Name = "Alkhasm"
+        Me.alkhasm.OptionsColumn.AllowShowHide = False
+        Me.alkhasm.Width = 64
+        '
+        'G_fat_info
+        '
+        Me.G_fat_info.Caption = "G_fat_info"
+        Me.G_fat_info.FieldName = "FatoraInfo"
+        Me.G_fat_info.MinWidth = 17
+        Me.G_fat_info.Name = "G_fat_info"
+        Me.G_fat_info.OptionsColumn.AllowShowHide = False
+        Me.G_fat_info.Width = 64
+        '
+        'SideRight
+        '
+        Me.SideRight.BorderThickness = 0
+        Me.SideRight.Dock = System.Windows.Forms.DockStyle.Left
+        Me.SideRight.Location = New System.Drawing.Point(0, 120)
+        Me.SideRight.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.SideRight.Name = "SideRight"
+        Me.SideRight.Size = New System.Drawing.Size(3, 353)
+        Me.SideRight.TabIndex = 12
+        Me.SideRight.TabStop = False
+        '
+        'SideLeft
+        '
+        Me.SideLeft.BorderThickness = 0
+        Me.SideLeft.Dock = System.Windows.Forms.DockStyle.Right
+        Me.SideLeft.Location = New System.Drawing.Point(783, 120)
+        Me.SideLeft.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.SideLeft.Name = "SideLeft"
+        Me.SideLeft.Size = New System.Drawing.Size(3, 353)
+        Me.SideLeft.TabIndex = 13
+        Me.SideLeft.TabStop = False
+        '
+        'SideTop
+        '
+        Me.SideTop.BorderThickness = 0
+        Me.SideTop.Controls.Add(Me.Group_1)
+        Me.SideTop.Dock = System.Windows.Forms.DockStyle.Top
+        Me.SideTop.Location = New System.Drawing.Point(0, 0)
+        Me.SideTop.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.SideTop.Name = "SideTop"
+        Me.SideTop.Size = New System.Drawing.Size(786, 120)
+        Me.SideTop.TabIndex = 10
+        Me.SideTop.TabStop = False
+        '
+        'Group_1
+        '
+        Me.Group_1.BorderStyle = DevExpress.XtraEditors.Controls.BorderStyles.NoBorder
+        Me.Group_1.Controls.Add(Me.Ch_show_sum)
+        Me.Group_1.Controls.Add(Me.LabelControl9)
+        Me.Group_1.Controls.Add(Me.Group_2)
+        Me.Group_1.Controls.Add(Me.CmbPayMethod)
+        Me.Group_1.Controls.Add(Me.LblPayMethod)
+        Me.Group_1.Controls.Add(Me.CmbAlfatra)
+        Me.Group_1.Controls.Add(Me.LblAlfatra)
+        Me.Group_1.Controls.Add(Me.EiadaTypeNo)
+        Me.Group_1.Controls.Add(Me.LabelControl45)
+        Me.Group_1.Controls.Add(Me.EiadaTypeName)
+        Me.Group_1.Controls.Add(Me.EiadaNo)
+        Me.Group_1.Controls.Add(Me.DocNo)
+        Me.Group_1.Controls.Add(Me.EiadaName)
+        Me.Group_1.Controls.Add(Me.DocName)
+        Me.Group_1.Controls.Add(Me.LabelControl16)
+        Me.Group_1.Controls.Add(Me.LabelControl17)
+        Me.Group_1.Controls.Add(Me.BtnSearchTreeCost)
+        Me.Group_1.Controls.Add(Me.TreeCostID)
+        Me.Group_1.Controls.Add(Me.TreeCostName)
+        Me.Group_1.Controls.Add(Me.LabelControl10)
+        Me.Group_1.Controls.Add(Me.LabelControl2)
+        Me.Group_1.Controls.Add(Me.LabelControl1)
+        Me.Group_1.Controls.Add(Me.ToDate)
+        Me.Group_1.Controls.Add(Me.FromDate)
+        Me.Group_1.Dock = System.Windows.Forms.DockStyle.Right
+        Me.Group_1.Location = New System.Drawing.Point(1, 0)
+        Me.Group_1.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.Group_1.Name = "Group_1"
+        Me.Group_1.ShowCaption = False
+        Me.Group_1.Size = New System.Drawing.Size(785, 120)
+        Me.Group_1.TabIndex = 0
+        Me.Group_1.TabStop = True
+        Me.Group_1.Text = "البحث"
+        '
+        'Ch_show_sum
+        '
+        Me.Ch_show_sum.EnterMoveNextControl = True
+        Me.Ch_show_sum.Location = New System.Drawing.Point(314, 88)
+        Me.Ch_show_sum.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.Ch_show_sum.Name = "Ch_show_sum"
+        Me.Ch_show_sum.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 8.0!, System.Drawing.FontStyle.Bold)
+        Me.Ch_show_sum.Properties.Appearance.Options.UseFont = True
+        Me.Ch_show_sum.Properties.AutoWidth = True
+        Me.Ch_show_sum.Properties.Caption = "إظهار تفاصيل المجموع"
+        Me.Ch_show_sum.Size = New System.Drawing.Size(126, 18)
+        Me.Ch_show_sum.TabIndex = 23
+        Me.Ch_show_sum.Tag = "CLEAR"
+        '
+        'LabelControl9
+        '
+        Me.LabelControl9.Appearance.Options.UseFont = True
+        Me.LabelControl9.Location = New System.Drawing.Point(136, 54)
+        Me.LabelControl9.Margin = New System.Windows.Forms.Padding(3, 1, 3, 1)
+        Me.LabelControl9.Name = "LabelControl9"
+        Me.LabelControl9.Size = New System.Drawing.Size(64, 13)
+        Me.LabelControl9.TabIndex = 13
+        Me.LabelControl9.Text = "نوع المعاملة :"
+        '
+        'Group_2
+        '
+        Me.Group_2.Controls.Add(Me.ch_private)
+        Me.Group_2.Controls.Add(Me.ch_company)
+        Me.Group_2.Location = New System.Drawing.Point(3, 44)
+        Me.Group_2.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.Group_2.Name = "Group_2"
+        Me.Group_2.ShowCaption = False
+        Me.Group_2.Size = New System.Drawing.Size(127, 33)
+        Me.Group_2.TabIndex = 14
+        Me.Group_2.Text = "نوع المعاملة"
+        '
+        'ch_private
+        '
+        Me.ch_private.EnterMoveNextControl = True
+        Me.ch_private.Location = New System.Drawing.Point(67, 7)
+        Me.ch_private.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.ch_private.Name = "ChPrivate"
+        Me.ch_private.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 8.0!, System.Drawing.FontStyle.Bold)
+        Me.ch_private.Properties.Appearance.Options.UseFont = True
+        Me.ch_private.Properties.AutoWidth = True
+        Me.ch_private.Properties.Caption = "خاص"
+        Me.ch_private.Size = New System.Drawing.Size(55, 18)
+        Me.ch_private.TabIndex = 0
+        Me.ch_private.Tag = "CLEAR"
+        '
+        'ch_company
+        '
+        Me.ch_company.EnterMoveNextControl = True
+        Me.ch_company.Location = New System.Drawing.Point(5, 7)
+        Me.ch_company.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.ch_company.Name = "ChCompany"
+        Me.ch_company.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 8.0!, System.Drawing.FontStyle.Bold)
+        Me.ch_company.Properties.Appearance.Options.UseFont = True
+        Me.ch_company.Properties.AutoWidth = True
+        Me.ch_company.Properties.Caption = "شركة"
+        Me.ch_company.Size = New System.Drawing.Size(56, 18)
+        Me.ch_company.TabIndex = 1
+        Me.ch_company.Tag = "CLEAR"
+        '
+        'CmbPayMethod
+        '
+        Me.CmbPayMethod.EditValue = "الكل"
+        Me.CmbPayMethod.EnterMoveNextControl = True
+        Me.CmbPayMethod.Location = New System.Drawing.Point(238, 50)
+        Me.CmbPayMethod.Margin = New System.Windows.Forms.Padding(3, 1, 3, 1)
+        Me.CmbPayMethod.Name = "CmbPayMethod"
+        Me.CmbPayMethod.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 8.0!)
+        Me.CmbPayMethod.Properties.Appearance.Options.UseFont = True
+        Me.CmbPayMethod.Properties.Appearance.Options.UseTextOptions = True
+        Me.CmbPayMethod.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.CmbPayMethod.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo)})
+        Me.CmbPayMethod.Properties.Items.AddRange(New Object() {"الكل", "نقدي", "آجل", "بطاقة"})
+        Me.CmbPayMethod.Properties.MaxLength = 14
+        Me.CmbPayMethod.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
+        Me.CmbPayMethod.Size = New System.Drawing.Size(75, 20)
+        Me.CmbPayMethod.TabIndex = 12
+        Me.CmbPayMethod.Tag = ""
+        '
+        'LblPayMethod
+        '
+        Me.LblPayMethod.Appearance.Options.UseFont = True
+        Me.LblPayMethod.Location = New System.Drawing.Point(318, 54)
+        Me.LblPayMethod.Margin = New System.Windows.Forms.Padding(3, 1, 3, 1)
+        Me.LblPayMethod.Name = "LblPayMethod"
+        Me.LblPayMethod.Size = New System.Drawing.Size(65, 13)
+        Me.LblPayMethod.TabIndex = 11
+        Me.LblPayMethod.Text = "طريقة الدفع :"
+        '
+        'CmbAlfatra
+        '
+        Me.CmbAlfatra.EditValue = "الكل"
+        Me.CmbAlfatra.EnterMoveNextControl = True
+        Me.CmbAlfatra.Location = New System.Drawing.Point(389, 50)
+        Me.CmbAlfatra.Margin = New System.Windows.Forms.Padding(3, 1, 3, 1)
+        Me.CmbAlfatra.Name = "CmbAlfatra"
+        Me.CmbAlfatra.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 8.0!)
+        Me.CmbAlfatra.Properties.Appearance.Options.UseFont = True
+        Me.CmbAlfatra.Properties.Appearance.Options.UseTextOptions = True
+        Me.CmbAlfatra.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.CmbAlfatra.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo)})
+        Me.CmbAlfatra.Properties.Items.AddRange(New Object() {"الكل", "صباحية", "مسائية", "ليلية", "مناوبة"})
+        Me.CmbAlfatra.Properties.MaxLength = 14
+        Me.CmbAlfatra.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
+        Me.CmbAlfatra.Size = New System.Drawing.Size(75, 20)
+        Me.CmbAlfatra.TabIndex = 10
+        Me.CmbAlfatra.Tag = ""
+        '
+        'LblAlfatra
+        '
+        Me.LblAlfatra.Appearance.Options.UseFont = True
+        Me.LblAlfatra.Location = New System.Drawing.Point(469, 54)
+        Me.LblAlfatra.Margin = New System.Windows.Forms.Padding(3, 1, 3, 1)
+        Me.LblAlfatra.Name = "LblAlfatra"
+        Me.LblAlfatra.Size = New System.Drawing.Size(39, 13)
+        Me.LblAlfatra.TabIndex = 9
+        Me.LblAlfatra.Text = "الفترة :"
+        '
+        'EiadaTypeNo
+        '
+        Me.EiadaTypeNo.EnterMoveNextControl = True
+        Me.EiadaTypeNo.Location = New System.Drawing.Point(668, 16)
+        Me.EiadaTypeNo.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.EiadaTypeNo.Name = "EiadaTypeNo"
+        Me.EiadaTypeNo.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 8.0!)
+        Me.EiadaTypeNo.Properties.Appearance.Options.UseFont = True
+        Me.EiadaTypeNo.Properties.Appearance.Options.UseTextOptions = True
+        Me.EiadaTypeNo.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.EiadaTypeNo.Properties.ReadOnly = True
+        Me.EiadaTypeNo.Size = New System.Drawing.Size(46, 20)
+        Me.EiadaTypeNo.TabIndex = 1
+        Me.EiadaTypeNo.TabStop = False
+        Me.EiadaTypeNo.Tag = ""
+        Me.EiadaTypeNo.Visible = False
+        '
+        'LabelControl45
+        '
+        Me.LabelControl45.Location = New System.Drawing.Point(718, 20)
+        Me.LabelControl45.Name = "LabelControl45"
+        Me.LabelControl45.Size = New System.Drawing.Size(62, 13)
+        Me.LabelControl45.TabIndex = 0
+        Me.LabelControl45.Text = "نوع القسم :"
+        '
+        'EiadaTypeName
+        '
+        Me.EiadaTypeName.EnterMoveNextControl = True
+        Me.EiadaTypeName.Location = New System.Drawing.Point(538, 16)
+        Me.EiadaTypeName.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.EiadaTypeName.Name = "EiadaTypeName"
+        Me.EiadaTypeName.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 8.0!)
+        Me.EiadaTypeName.Properties.Appearance.Options.UseFont = True
+        Me.EiadaTypeName.Properties.Appearance.Options.UseTextOptions = True
+        Me.EiadaTypeName.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.EiadaTypeName.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.EiadaTypeName.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo), New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Clear)})
+        Me.EiadaTypeName.Properties.DisplayFormat.FormatString = "d"
+        Me.EiadaTypeName.Properties.DisplayFormat.FormatType = DevExpress.Utils.FormatType.DateTime
+        Me.EiadaTypeName.Properties.EditFormat.FormatString = "d"
+        Me.EiadaTypeName.Properties.EditFormat.FormatType = DevExpress.Utils.FormatType.DateTime
+        Me.EiadaTypeName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
+        Me.EiadaTypeName.Size = New System.Drawing.Size(176, 20)
+        Me.EiadaTypeName.TabIndex = 2
+        Me.EiadaTypeName.Tag = ""
+        '
+        'EiadaNo
+        '
+        Me.EiadaNo.EnterMoveNextControl = True
+        Me.EiadaNo.Location = New System.Drawing.Point(418, 12)
+        Me.EiadaNo.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.EiadaNo.Name = "EiadaNo"
+        Me.EiadaNo.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 8.0!)
+        Me.EiadaNo.Properties.Appearance.Options.UseFont = True
+        Me.EiadaNo.Properties.Appearance.Options.UseTextOptions = True
+        Me.EiadaNo.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.EiadaNo.Properties.ReadOnly = True
+        Me.EiadaNo.Size = New System.Drawing.Size(46, 20)
+        Me.EiadaNo.TabIndex = 4
+        Me.EiadaNo.TabStop = False
+        Me.EiadaNo.Visible = False
+        '
+        'DocNo
+        '
+        Me.DocNo.EnterMoveNextControl = True
+        Me.DocNo.Location = New System.Drawing.Point(161, 11)
+        Me.DocNo.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.DocNo.Name = "DocNo"
+        Me.DocNo.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 8.0!)
+        Me.DocNo.Properties.Appearance.Options.UseFont = True
+        Me.DocNo.Properties.Appearance.Options.UseTextOptions = True
+        Me.DocNo.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.DocNo.Properties.ReadOnly = True
+        Me.DocNo.Size = New System.Drawing.Size(46, 20)
+        Me.DocNo.TabIndex = 7
+        Me.DocNo.TabStop = False
+        Me.DocNo.Visible = False
+        '
+        'EiadaName
+        '
+        Me.EiadaName.EnterMoveNextControl = True
+        Me.EiadaName.Location = New System.Drawing.Point(289, 12)
+        Me.EiadaName.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.EiadaName.Name = "EiadaName"
+        Me.EiadaName.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 8.0!)
+        Me.EiadaName.Properties.Appearance.Options.UseFont = True
+        Me.EiadaName.Properties.Appearance.Options.UseTextOptions = True
+        Me.EiadaName.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.EiadaName.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo), New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Clear)})
+        Me.EiadaName.Properties.DisplayFormat.FormatType = DevExpress.Utils.FormatType.DateTime
+        Me.EiadaName.Properties.EditFormat.FormatType = DevExpress.Utils.FormatType.DateTime
+        Me.EiadaName.Properties.MaxLength = 50
+        Me.EiadaName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
+        Me.EiadaName.Size = New System.Drawing.Size(175, 20)
+        Me.EiadaName.TabIndex = 5
+        '
+        'DocName
+        '
+        Me.DocName.EnterMoveNextControl = True
+        Me.DocName.Location = New System.Drawing.Point(3, 11)
+        Me.DocName.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.DocName.Name = "DocName"
+        Me.DocName.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 8.0!)
+        Me.DocName.Properties.Appearance.Options.UseFont = True
+        Me.DocName.Properties.Appearance.Options.UseTextOptions = True
+        Me.DocName.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.DocName.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo), New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Clear)})
+        Me.DocName.Properties.DisplayFormat.FormatType = DevExpress.Utils.FormatType.DateTime
+        Me.DocName.Properties.EditFormat.FormatType = DevExpress.Utils.FormatType.DateTime
+        Me.DocName.Properties.MaxLength = 50
+        Me.DocName.Properties.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.DisableTextEditor
+        Me.DocName.Size = New System.Drawing.Size(204, 20)
+        Me.DocName.TabIndex = 8
+        '
+        'LabelControl16
+        '
+        Me.LabelControl16.Location = New System.Drawing.Point(212, 15)
+        Me.LabelControl16.Name = "LabelControl16"
+        Me.LabelControl16.Size = New System.Drawing.Size(71, 13)
+        Me.LabelControl16.TabIndex = 6
+        Me.LabelControl16.Text = "اسم الطبيب :"
+        '
+        'LabelControl17
+        '
+        Me.LabelControl17.Location = New System.Drawing.Point(469, 16)
+        Me.LabelControl17.Name = "LabelControl17"
+        Me.LabelControl17.Size = New System.Drawing.Size(63, 13)
+        Me.LabelControl17.TabIndex = 3
+        Me.LabelControl17.Text = "اسم القسم :"
+        '
+        'BtnSearchTreeCost
+        '
+        Me.BtnSearchTreeCost.AllowFocus = False
+        Me.BtnSearchTreeCost.ImageOptions.Image = CType(resources.GetObject("BtnSearchTreeCost.ImageOptions.Image"), System.Drawing.Image)
+        Me.BtnSearchTreeCost.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.MiddleCenter
+        Me.BtnSearchTreeCost.Location = New System.Drawing.Point(538, 50)
+        Me.BtnSearchTreeCost.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.BtnSearchTreeCost.Name = "BtnSearchTreeCost"
+        Me.BtnSearchTreeCost.ShowFocusRectangle = DevExpress.Utils.DefaultBoolean.[False]
+        Me.BtnSearchTreeCost.Size = New System.Drawing.Size(25, 20)
+        Me.BtnSearchTreeCost.TabIndex = 22
+        Me.BtnSearchTreeCost.TabStop = False
+        '
+        'TreeCostID
+        '
+        Me.TreeCostID.Location = New System.Drawing.Point(663, 50)
+        Me.TreeCostID.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.TreeCostID.Name = "TreeCostID"
+        Me.TreeCostID.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 8.0!)
+        Me.TreeCostID.Properties.Appearance.Options.UseFont = True
+        Me.TreeCostID.Properties.Appearance.Options.UseTextOptions = True
+        Me.TreeCostID.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.TreeCostID.Size = New System.Drawing.Size(51, 20)
+        Me.TreeCostID.TabIndex = 20
+        Me.TreeCostID.TabStop = False
+        Me.TreeCostID.Visible = False
+        '
+        'TreeCostName
+        '
+        Me.TreeCostName.EnterMoveNextControl = True
+        Me.TreeCostName.Location = New System.Drawing.Point(538, 50)
+        Me.TreeCostName.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.TreeCostName.Name = "TreeCostName"
+        Me.TreeCostName.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 8.0!)
+        Me.TreeCostName.Properties.Appearance.Options.UseFont = True
+        Me.TreeCostName.Size = New System.Drawing.Size(176, 20)
+        Me.TreeCostName.TabIndex = 21
+        '
+        'LabelControl10
+        '
+        Me.LabelControl10.Appearance.Options.UseFont = True
+        Me.LabelControl10.Location = New System.Drawing.Point(718, 54)
+        Me.LabelControl10.Margin = New System.Windows.Forms.Padding(3, 1, 3, 1)
+        Me.LabelControl10.Name = "LabelControl10"
+        Me.LabelControl10.Size = New System.Drawing.Size(63, 13)
+        Me.LabelControl10.TabIndex = 19
+        Me.LabelControl10.Text = "مركز التكلفة :"
+        '
+        'LabelControl2
+        '
+        Me.LabelControl2.Appearance.Options.UseFont = True
+        Me.LabelControl2.Location = New System.Drawing.Point(551, 91)
+        Me.LabelControl2.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.LabelControl2.Name = "LabelControl2"
+        Me.LabelControl2.Size = New System.Drawing.Size(54, 13)
+        Me.LabelControl2.TabIndex = 17
+        Me.LabelControl2.Text = "إلي تاريخ :"
+        '
+        'LabelControl1
+        '
+        Me.LabelControl1.Appearance.Options.UseFont = True
+        Me.LabelControl1.Location = New System.Drawing.Point(719, 91)
+        Me.LabelControl1.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.LabelControl1.Name = "LabelControl1"
+        Me.LabelControl1.Size = New System.Drawing.Size(51, 13)
+        Me.LabelControl1.TabIndex = 15
+        Me.LabelControl1.Text = "من تاريخ :"
+        '
+        'ToDate
+        '
+        Me.ToDate.EditValue = Nothing
+        Me.ToDate.EnterMoveNextControl = True
+        Me.ToDate.Location = New System.Drawing.Point(443, 87)
+        Me.ToDate.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.ToDate.Name = "ToDate"
+        Me.ToDate.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 8.0!)
+        Me.ToDate.Properties.Appearance.Options.UseFont = True
+        Me.ToDate.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo)})
+        Me.ToDate.Properties.CalendarTimeProperties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo)})
+        Me.ToDate.Size = New System.Drawing.Size(103, 20)
+        Me.ToDate.TabIndex = 18
+        '
+        'FromDate
+        '
+        Me.FromDate.EditValue = Nothing
+        Me.FromDate.EnterMoveNextControl = True
+        Me.FromDate.Location = New System.Drawing.Point(611, 87)
+        Me.FromDate.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.FromDate.Name = "FromDate"
+        Me.FromDate.Properties.Appearance.Font = New System.Drawing.Font("Segoe UI", 8.0!)
+        Me.FromDate.Properties.Appearance.Options.UseFont = True
+        Me.FromDate.Properties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo)})
+        Me.FromDate.Properties.CalendarTimeProperties.Buttons.AddRange(New DevExpress.XtraEditors.Controls.EditorButton() {New DevExpress.XtraEditors.Controls.EditorButton(DevExpress.XtraEditors.Controls.ButtonPredefines.Combo)})
+        Me.FromDate.Size = New System.Drawing.Size(103, 20)
+        Me.FromDate.TabIndex = 16
+        '
+        'SidePanel1
+        '
+        Me.SidePanel1.BorderThickness = 0
+        Me.SidePanel1.Controls.Add(Me.PanelControl1)
+        Me.SidePanel1.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.SidePanel1.Location = New System.Drawing.Point(0, 473)
+        Me.SidePanel1.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.SidePanel1.MaximumSize = New System.Drawing.Size(0, 54)
+        Me.SidePanel1.Name = "SidePanel1"
+        Me.SidePanel1.Size = New System.Drawing.Size(786, 54)
+        Me.SidePanel1.TabIndex = 15
+        Me.SidePanel1.TabStop = False
+        '
+        'PanelControl1
+        '
+        Me.PanelControl1.Controls.Add(Me.BtnPrint)
+        Me.PanelControl1.Controls.Add(Me.BtnNew)
+        Me.PanelControl1.Controls.Add(Me.btn_Search)
+        Me.PanelControl1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.PanelControl1.Location = New System.Drawing.Point(0, 0)
+        Me.PanelControl1.Margin = New System.Windows.Forms.Padding(3, 4, 3, 4)
+        Me.PanelControl1.Name = "PanelControl1"
+        Me.PanelControl1.Size = New System.Drawing.Size(786, 54)
+        Me.PanelControl1.TabIndex = 10
+        '
+        'BtnPrint
+        '
+        Me.BtnPrint.Dock = System.Windows.Forms.DockStyle.Right
+        Me.BtnPrint.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.MiddleCenter
+        Me.BtnPrint.ImageOptions.SvgImage = CType(resources.GetObject("BtnPrint.ImageOptions.SvgImage"), DevExpress.Utils.Svg.SvgImage)
+        Me.BtnPrint.Location = New System.Drawing.Point(604, 2)
+        Me.BtnPrint.Margin = New System.Windows.Forms.Padding(3, 4, 3, 4)
+        Me.BtnPrint.Name = "BtnPrint"
+        Me.BtnPrint.PaintStyle = DevExpress.XtraEditors.Controls.PaintStyles.Light
+        Me.BtnPrint.Size = New System.Drawing.Size(60, 50)
+        Me.BtnPrint.TabIndex = 17
+        Me.BtnPrint.TabStop = False
+        Me.BtnPrint.ToolTip = "طباعة (F2)"
+        '
+        'BtnNew
+        '
+        Me.BtnNew.Dock = System.Windows.Forms.DockStyle.Right
+        Me.BtnNew.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.MiddleCenter
+        Me.BtnNew.ImageOptions.SvgImage = CType(resources.GetObject("BtnNew.ImageOptions.SvgImage"), DevExpress.Utils.Svg.SvgImage)
+        Me.BtnNew.Location = New System.Drawing.Point(664, 2)
+        Me.BtnNew.Margin = New System.Windows.Forms.Padding(3, 4, 3, 4)
+        Me.BtnNew.Name = "BtnNew"
+        Me.BtnNew.PaintStyle = DevExpress.XtraEditors.Controls.PaintStyles.Light
+        Me.BtnNew.Size = New System.Drawing.Size(60, 50)
+        Me.BtnNew.TabIndex = 11
+        Me.BtnNew.TabStop = False
+        Me.BtnNew.ToolTip = "جديد (F1)"
+        '
+        'btn_Search
+        '
+        Me.btn_Search.Dock = System.Windows.Forms.DockStyle.Right
+        Me.btn_Search.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.MiddleCenter
+        Me.btn_Search.ImageOptions.SvgImage = CType(resources.GetObject("btn_Search.ImageOptions.SvgImage"), DevExpress.Utils.Svg.SvgImage)
+        Me.btn_Search.Location = New System.Drawing.Point(724, 2)
+        Me.btn_Search.Margin = New System.Windows.Forms.Padding(3, 4, 3, 4)
+        Me.btn_Search.Name = "btn_Search"
+        Me.btn_Search.PaintStyle = DevExpress.XtraEditors.Controls.PaintStyles.Light
+        Me.btn_Search.Size = New System.Drawing.Size(60, 50)
+        Me.btn_Search.TabIndex = 18
+        Me.btn_Search.ToolTip = "بحث"
+        '
+        'FrmDoctorMelsavel
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(786, 527)
+        Me.Controls.Add(Me.SideFill)
+        Me.Controls.Add(Me.SideLeft)
+        Me.Controls.Add(Me.SideRight)
+        Me.Controls.Add(Me.SideTop)
+        Me.Controls.Add(Me.SidePanel1)
+        Me.KeyPreview = True
+        Me.Margin = New System.Windows.Forms.Padding(3, 2, 3, 2)
+        Me.Name = "FrmDoctorMelsavel"
+        Me.RightToLeft = System.Windows.Forms.RightToLeft.Yes
+        Me.RightToLeftLayout = True
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+        Me.Text = "تقرير يومية الأطباء"
+        Me.SideFill.ResumeLayout(False)
+        CType(Me.GridControl1, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.GridView1, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.SideTop.ResumeLayout(False)
+        CType(Me.Group_1, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.Group_1.ResumeLayout(False)
+        Me.Group_1.PerformLayout()
+        CType(Me.Ch_show_sum.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.Group_2, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.Group_2.ResumeLayout(False)
+        Me.Group_2.PerformLayout()
+        CType(Me.ch_private.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ch_company.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.CmbPayMethod.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.CmbAlfatra.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.EiadaTypeNo.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.EiadaTypeName.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.EiadaNo.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.DocNo.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.EiadaName.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.DocName.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.TreeCostID.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.TreeCostName.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ToDate.Properties.CalendarTimeProperties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ToDate.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.FromDate.Properties.CalendarTimeProperties, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.FromDate.Properties, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.SidePanel1.ResumeLayout(False)
+        CType(Me.PanelControl1, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.PanelControl1.ResumeLayout(False)
+        Me.ReportFilterLayout = New DevExpress.XtraLayout.LayoutControl()
+        Me.ReportFilterRoot = New DevExpress.XtraLayout.LayoutControlGroup()
+        Me.ReportQuickFilters = New DevExpress.XtraLayout.LayoutControlGroup()
+        Me.ReportLayoutFilterButton = New DevExpress.XtraLayout.LayoutControlItem()
+        Me.ReportAdvancedSummary = New DevExpress.XtraEditors.LabelControl()
+        Me.ReportLayoutSummary = New DevExpress.XtraLayout.LayoutControlItem()
+        Me.BtnReportFilters = New DevExpress.XtraEditors.SimpleButton()
+        Me.ReportResultsHost = New DevExpress.XtraEditors.PanelControl()
+        Me.ReportFilterDrawer = New DevExpress.XtraEditors.PanelControl()
+        Me.ReportDrawerHeader = New DevExpress.XtraEditors.PanelControl()
+        Me.ReportDrawerHeaderLayout = New System.Windows.Forms.TableLayoutPanel()
+        Me.ReportDrawerTitle = New DevExpress.XtraEditors.LabelControl()
+        Me.BtnPinReportFilters = New DevExpress.XtraEditors.CheckButton()
+        Me.ReportDrawerViewport = New DevExpress.XtraEditors.XtraScrollableControl()
+        Me.ReportDrawerLayout = New DevExpress.XtraLayout.LayoutControl()
+        Me.ReportDrawerRoot = New DevExpress.XtraLayout.LayoutControlGroup()
+        Me.ReportPrimaryFilters = New DevExpress.XtraLayout.LayoutControlGroup()
+        Me.ReportAdvancedFilters = New DevExpress.XtraLayout.LayoutControlGroup()
+        Me.ReportDrawerSpace = New DevExpress.XtraLayout.EmptySpaceItem()
+        Me.ReportSectionTransaction = New DevExpress.XtraLayout.SimpleLabelItem()
+        Me.ReportSectionContext = New DevExpress.XtraLayout.SimpleLabelItem()
+        Me.ReportSectionView = New DevExpress.XtraLayout.SimpleLabelItem()
+        Me.ReportLayoutFromDate = New DevExpress.XtraLayout.LayoutControlItem()
+        Me.ReportLayoutToDate = New DevExpress.XtraLayout.LayoutControlItem()
+        Me.ReportLayoutCmbAlfatra = New DevExpress.XtraLayout.LayoutControlItem()
+        Me.ReportLayoutEiadaTypeName = New DevExpress.XtraLayout.LayoutControlItem()
+        Me.ReportLayoutEiadaName = New DevExpress.XtraLayout.LayoutControlItem()
+        Me.ReportLayoutDocName = New DevExpress.XtraLayout.LayoutControlItem()
+        Me.ReportLayoutCmbPayMethod = New DevExpress.XtraLayout.LayoutControlItem()
+        Me.ReportLayoutch_private = New DevExpress.XtraLayout.LayoutControlItem()
+        Me.ReportLayoutch_company = New DevExpress.XtraLayout.LayoutControlItem()
+        Me.ReportLayoutTreeCostName = New DevExpress.XtraLayout.LayoutControlItem()
+        Me.ReportLayoutCh_show_sum = New DevExpress.XtraLayout.LayoutControlItem()
+        CType(Me.ReportFilterLayout, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportFilterRoot, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportQuickFilters, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportLayoutFilterButton, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportLayoutSummary, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportResultsHost, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportFilterDrawer, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportDrawerHeader, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportDrawerLayout, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportDrawerRoot, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportPrimaryFilters, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportAdvancedFilters, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportDrawerSpace, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportLayoutFromDate, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportLayoutToDate, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportLayoutCmbAlfatra, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportLayoutEiadaTypeName, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportLayoutEiadaName, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportLayoutDocName, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportLayoutCmbPayMethod, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportLayoutch_private, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportLayoutch_company, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportLayoutTreeCostName, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ReportLayoutCh_show_sum, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.ReportFilterLayout.SuspendLayout()
+        Me.ReportDrawerLayout.SuspendLayout()
+        Me.ReportResultsHost.SuspendLayout()
+        Me.ReportFilterDrawer.SuspendLayout()
+        Me.ReportDrawerHeader.SuspendLayout()
+        Me.ReportDrawerViewport.SuspendLayout()
+        '
+        'ReportFilterLayout
+        '
+        Me.ReportFilterLayout.Name = "ReportFilterLayout"
+        Me.ReportFilterLayout.Root = Me.ReportFilterRoot
+        Me.ReportFilterLayout.OptionsFocus.EnableAutoTabOrder = False
+        Me.ReportFilterLayout.Dock = System.Windows.Forms.DockStyle.Top
+        Me.ReportFilterLayout.AutoSize = False
+        Me.ReportFilterLayout.Size = New System.Drawing.Size(840, 82)
+        Me.ReportFilterLayout.RightToLeft = System.Windows.Forms.RightToLeft.Yes
+        Me.ReportFilterLayout.AllowCustomization = False
+        '
+        'ReportFilterRoot
+        '
+        Me.ReportFilterRoot.Name = "ReportFilterRoot"
+        Me.ReportFilterRoot.TextVisible = False
+        Me.ReportFilterRoot.GroupBordersVisible = False
+        Me.ReportFilterRoot.Padding = New DevExpress.XtraLayout.Utils.Padding(12, 12, 4, 4)
+        Me.ReportFilterRoot.LayoutMode = DevExpress.XtraLayout.Utils.LayoutMode.Table
+        Me.ReportFilterRoot.OptionsTableLayoutGroup.ColumnDefinitions.AddRange(New DevExpress.XtraLayout.ColumnDefinition() {New DevExpress.XtraLayout.ColumnDefinition() With {.SizeType = System.Windows.Forms.SizeType.Percent, .Width = 100.0R}})
+        Me.ReportFilterRoot.OptionsTableLayoutGroup.RowDefinitions.AddRange(New DevExpress.XtraLayout.RowDefinition() {New DevExpress.XtraLayout.RowDefinition() With {.SizeType = System.Windows.Forms.SizeType.Absolute, .Height = 40.0R}, New DevExpress.XtraLayout.RowDefinition() With {.SizeType = System.Windows.Forms.SizeType.Absolute, .Height = 22.0R}})
+        '
+        'ReportQuickFilters
+        '
+        Me.ReportQuickFilters.Name = "ReportQuickFilters"
+        Me.ReportQuickFilters.Text = ""
+        Me.ReportQuickFilters.TextVisible = False
+        Me.ReportQuickFilters.GroupBordersVisible = False
+        Me.ReportQuickFilters.Padding = New DevExpress.XtraLayout.Utils.Padding(0, 0, 0, 0)
+        Me.ReportQuickFilters.LayoutMode = DevExpress.XtraLayout.Utils.LayoutMode.Table
+        Me.ReportQuickFilters.OptionsTableLayoutGroup.ColumnDefinitions.AddRange(New DevExpress.XtraLayout.ColumnDefinition() {New DevExpress.XtraLayout.ColumnDefinition() With {.SizeType = System.Windows.Forms.SizeType.Percent, .Width = 33.3333R}, New DevExpress.XtraLayout.ColumnDefinition() With {.SizeType = System.Windows.Forms.SizeType.Percent, .Width = 33.3333R}, New DevExpress.XtraLayout.ColumnDefinition() With {.SizeType = System.Windows.Forms.SizeType.Percent, .Width = 33.3333R}, New DevExpress.XtraLayout.ColumnDefinition() With {.SizeType = System.Windows.Forms.SizeType.Absolute, .Width = 140.0R}})
+        Me.ReportQuickFilters.OptionsTableLayoutGroup.RowDefinitions.AddRange(New DevExpress.XtraLayout.RowDefinition() {New DevExpress.XtraLayout.RowDefinition() With {.SizeType = System.Windows.Forms.SizeType.Absolute, .Height = 34.0R}})
+        Me.ReportFilterLayout.Controls.Add(Me.FromDate)
+        Me.FromDate.Dock = System.Windows.Forms.DockStyle.None
+        Me.FromDate.Anchor = System.Windows.Forms.AnchorStyles.None
+        Me.FromDate.TabIndex = 0
+        Me.FromDate.TabStop = True
+        Me.ReportLayoutFromDate.Name = "ReportLayoutFromDate"
+        Me.ReportLayoutFromDate.Control = Me.FromDate
+        Me.ReportLayoutFromDate.ContentVertAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutFromDate.Text = "من تاريخ :"
+        Me.ReportLayoutFromDate.TextLocation = DevExpress.Utils.Locations.Left
+        Me.ReportLayoutFromDate.TextToControlDistance = 6
+        Me.ReportLayoutFromDate.AppearanceItemCaption.Options.UseTextOptions = True
+        Me.ReportLayoutFromDate.AppearanceItemCaption.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Far
+        Me.ReportLayoutFromDate.AppearanceItemCaption.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutFromDate.TextAlignMode = DevExpress.XtraLayout.TextAlignModeItem.CustomSize
+        Me.ReportLayoutFromDate.TextSize = New System.Drawing.Size(68, 18)
+        Me.FromDate.Properties.Appearance.Options.UseTextOptions = True
+        Me.FromDate.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.FromDate.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutFromDate.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 24, 2, 2)
+        Me.ReportLayoutFromDate.OptionsTableLayoutItem.RowIndex = 0
+        Me.ReportLayoutFromDate.OptionsTableLayoutItem.ColumnIndex = 0
+        Me.FromDate.ToolTip = "من تاريخ"
+        Me.FromDate.Visible = True
+        Me.ReportFilterLayout.Controls.Add(Me.ToDate)
+        Me.ToDate.Dock = System.Windows.Forms.DockStyle.None
+        Me.ToDate.Anchor = System.Windows.Forms.AnchorStyles.None
+        Me.ToDate.TabIndex = 1
+        Me.ToDate.TabStop = True
+        Me.ReportLayoutToDate.Name = "ReportLayoutToDate"
+        Me.ReportLayoutToDate.Control = Me.ToDate
+        Me.ReportLayoutToDate.ContentVertAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutToDate.Text = "إلى تاريخ :"
+        Me.ReportLayoutToDate.TextLocation = DevExpress.Utils.Locations.Left
+        Me.ReportLayoutToDate.TextToControlDistance = 6
+        Me.ReportLayoutToDate.AppearanceItemCaption.Options.UseTextOptions = True
+        Me.ReportLayoutToDate.AppearanceItemCaption.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Far
+        Me.ReportLayoutToDate.AppearanceItemCaption.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutToDate.TextAlignMode = DevExpress.XtraLayout.TextAlignModeItem.CustomSize
+        Me.ReportLayoutToDate.TextSize = New System.Drawing.Size(68, 18)
+        Me.ToDate.Properties.Appearance.Options.UseTextOptions = True
+        Me.ToDate.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.ToDate.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutToDate.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 4, 2, 2)
+        Me.ReportLayoutToDate.OptionsTableLayoutItem.RowIndex = 0
+        Me.ReportLayoutToDate.OptionsTableLayoutItem.ColumnIndex = 1
+        Me.ToDate.ToolTip = "إلى تاريخ"
+        Me.ToDate.Visible = True
+        Me.ReportFilterLayout.Controls.Add(Me.CmbAlfatra)
+        Me.CmbAlfatra.Dock = System.Windows.Forms.DockStyle.None
+        Me.CmbAlfatra.Anchor = System.Windows.Forms.AnchorStyles.None
+        Me.CmbAlfatra.TabIndex = 2
+        Me.CmbAlfatra.TabStop = True
+        Me.ReportLayoutCmbAlfatra.Name = "ReportLayoutCmbAlfatra"
+        Me.ReportLayoutCmbAlfatra.Control = Me.CmbAlfatra
+        Me.ReportLayoutCmbAlfatra.ContentVertAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutCmbAlfatra.Text = "الفترة :"
+        Me.ReportLayoutCmbAlfatra.TextLocation = DevExpress.Utils.Locations.Left
+        Me.ReportLayoutCmbAlfatra.TextToControlDistance = 6
+        Me.ReportLayoutCmbAlfatra.AppearanceItemCaption.Options.UseTextOptions = True
+        Me.ReportLayoutCmbAlfatra.AppearanceItemCaption.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Far
+        Me.ReportLayoutCmbAlfatra.AppearanceItemCaption.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutCmbAlfatra.TextAlignMode = DevExpress.XtraLayout.TextAlignModeItem.CustomSize
+        Me.ReportLayoutCmbAlfatra.TextSize = New System.Drawing.Size(68, 18)
+        Me.CmbAlfatra.Properties.Appearance.Options.UseTextOptions = True
+        Me.CmbAlfatra.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.CmbAlfatra.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutCmbAlfatra.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 4, 2, 2)
+        Me.ReportLayoutCmbAlfatra.OptionsTableLayoutItem.RowIndex = 0
+        Me.ReportLayoutCmbAlfatra.OptionsTableLayoutItem.ColumnIndex = 2
+        Me.CmbAlfatra.ToolTip = "الفترة"
+        Me.CmbAlfatra.Visible = True
+        Me.ReportFilterLayout.Controls.Add(Me.BtnReportFilters)
+        Me.BtnReportFilters.Name = "BtnReportFilters"
+        Me.BtnReportFilters.Text = "الفلاتر"
+        Me.BtnReportFilters.ToolTip = "إظهار أو إخفاء فلاتر التقرير"
+        Me.BtnReportFilters.TabIndex = 3
+        Me.BtnReportFilters.TabStop = True
+        Me.BtnReportFilters.Size = New System.Drawing.Size(126, 41)
+        Me.BtnReportFilters.PaintStyle = DevExpress.XtraEditors.Controls.PaintStyles.Light
+        Me.BtnReportFilters.ImageOptions.SvgImage = CType(resources.GetObject("ReportFilterImage"), DevExpress.Utils.Svg.SvgImage)
+        Me.BtnReportFilters.ImageOptions.SvgImageSize = New System.Drawing.Size(24, 24)
+        Me.BtnReportFilters.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.MiddleRight
+        Me.BtnReportFilters.ImageOptions.ImageToTextAlignment = DevExpress.XtraEditors.ImageAlignToText.LeftCenter
+        Me.BtnReportFilters.ImageOptions.ImageToTextIndent = 6
+        Me.ReportLayoutFilterButton.Name = "ReportLayoutFilterButton"
+        Me.ReportLayoutFilterButton.Control = Me.BtnReportFilters
+        Me.ReportLayoutFilterButton.ContentVertAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutFilterButton.TextVisible = False
+        Me.ReportLayoutFilterButton.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 4, 2, 2)
+        Me.ReportLayoutFilterButton.OptionsTableLayoutItem.RowIndex = 0
+        Me.ReportLayoutFilterButton.OptionsTableLayoutItem.ColumnIndex = 3
+        Me.ReportQuickFilters.Items.AddRange(New DevExpress.XtraLayout.BaseLayoutItem() {Me.ReportLayoutFromDate, Me.ReportLayoutToDate, Me.ReportLayoutCmbAlfatra, Me.ReportLayoutFilterButton})
+        Me.ReportQuickFilters.OptionsTableLayoutItem.RowIndex = 0
+        Me.ReportFilterLayout.Controls.Add(Me.ReportAdvancedSummary)
+        Me.ReportAdvancedSummary.Name = "ReportAdvancedSummary"
+        Me.ReportAdvancedSummary.AutoSizeMode = DevExpress.XtraEditors.LabelAutoSizeMode.None
+        Me.ReportAdvancedSummary.Appearance.Options.UseTextOptions = True
+        Me.ReportAdvancedSummary.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Near
+        Me.ReportAdvancedSummary.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportAdvancedSummary.Appearance.TextOptions.Trimming = DevExpress.Utils.Trimming.EllipsisCharacter
+        Me.ReportAdvancedSummary.Text = "حدد الفلاتر ثم اضغط بحث"
+        Me.ReportAdvancedSummary.TabIndex = 4
+        Me.ReportLayoutSummary.Name = "ReportLayoutSummary"
+        Me.ReportLayoutSummary.Control = Me.ReportAdvancedSummary
+        Me.ReportLayoutSummary.TextVisible = False
+        Me.ReportLayoutSummary.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 24, 0, 0)
+        Me.ReportLayoutSummary.SizeConstraintsType = DevExpress.XtraLayout.SizeConstraintsType.Custom
+        Me.ReportLayoutSummary.MinSize = New System.Drawing.Size(80, 22)
+        Me.ReportLayoutSummary.MaxSize = New System.Drawing.Size(0, 22)
+        Me.ReportLayoutSummary.OptionsTableLayoutItem.RowIndex = 1
+        Me.ReportFilterRoot.Items.AddRange(New DevExpress.XtraLayout.BaseLayoutItem() {Me.ReportQuickFilters, Me.ReportLayoutSummary})
+        '
+        'ReportPrimaryFilters
+        '
+        Me.ReportPrimaryFilters.Name = "ReportPrimaryFilters"
+        Me.ReportPrimaryFilters.Text = "الطبيب"
+        Me.ReportPrimaryFilters.TextVisible = True
+        Me.ReportPrimaryFilters.GroupBordersVisible = True
+        Me.ReportPrimaryFilters.Padding = New DevExpress.XtraLayout.Utils.Padding(0, 0, 0, 0)
+        Me.ReportPrimaryFilters.LayoutMode = DevExpress.XtraLayout.Utils.LayoutMode.Table
+        Me.ReportPrimaryFilters.OptionsTableLayoutGroup.ColumnDefinitions.AddRange(New DevExpress.XtraLayout.ColumnDefinition() {New DevExpress.XtraLayout.ColumnDefinition() With {.SizeType = System.Windows.Forms.SizeType.Percent, .Width = 100.0R}})
+        Me.ReportPrimaryFilters.OptionsTableLayoutGroup.RowDefinitions.AddRange(New DevExpress.XtraLayout.RowDefinition() {New DevExpress.XtraLayout.RowDefinition() With {.SizeType = System.Windows.Forms.SizeType.Absolute, .Height = 34.0R}, New DevExpress.XtraLayout.RowDefinition() With {.SizeType = System.Windows.Forms.SizeType.Absolute, .Height = 34.0R}, New DevExpress.XtraLayout.RowDefinition() With {.SizeType = System.Windows.Forms.SizeType.Absolute, .Height = 34.0R}})
+        Me.ReportDrawerLayout.Controls.Add(Me.EiadaTypeName)
+        Me.EiadaTypeName.Dock = System.Windows.Forms.DockStyle.None
+        Me.EiadaTypeName.Anchor = System.Windows.Forms.AnchorStyles.None
+        Me.EiadaTypeName.TabIndex = 0
+        Me.EiadaTypeName.TabStop = True
+        Me.ReportLayoutEiadaTypeName.Name = "ReportLayoutEiadaTypeName"
+        Me.ReportLayoutEiadaTypeName.Control = Me.EiadaTypeName
+        Me.ReportLayoutEiadaTypeName.ContentVertAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutEiadaTypeName.SizeConstraintsType = DevExpress.XtraLayout.SizeConstraintsType.Custom
+        Me.ReportLayoutEiadaTypeName.MinSize = New System.Drawing.Size(80, 34)
+        Me.ReportLayoutEiadaTypeName.MaxSize = New System.Drawing.Size(0, 34)
+        Me.ReportLayoutEiadaTypeName.Text = "نوع القسم :"
+        Me.ReportLayoutEiadaTypeName.TextLocation = DevExpress.Utils.Locations.Left
+        Me.ReportLayoutEiadaTypeName.TextToControlDistance = 6
+        Me.ReportLayoutEiadaTypeName.AppearanceItemCaption.Options.UseTextOptions = True
+        Me.ReportLayoutEiadaTypeName.AppearanceItemCaption.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Far
+        Me.ReportLayoutEiadaTypeName.AppearanceItemCaption.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutEiadaTypeName.TextAlignMode = DevExpress.XtraLayout.TextAlignModeItem.CustomSize
+        Me.ReportLayoutEiadaTypeName.TextSize = New System.Drawing.Size(88, 18)
+        Me.EiadaTypeName.Properties.Appearance.Options.UseTextOptions = True
+        Me.EiadaTypeName.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.EiadaTypeName.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutEiadaTypeName.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 4, 2, 2)
+        Me.ReportLayoutEiadaTypeName.OptionsTableLayoutItem.RowIndex = 0
+        Me.ReportLayoutEiadaTypeName.OptionsTableLayoutItem.ColumnIndex = 0
+        Me.EiadaTypeName.ToolTip = "نوع القسم"
+        Me.EiadaTypeName.Visible = True
+        Me.ReportDrawerLayout.Controls.Add(Me.EiadaName)
+        Me.EiadaName.Dock = System.Windows.Forms.DockStyle.None
+        Me.EiadaName.Anchor = System.Windows.Forms.AnchorStyles.None
+        Me.EiadaName.TabIndex = 1
+        Me.EiadaName.TabStop = True
+        Me.ReportLayoutEiadaName.Name = "ReportLayoutEiadaName"
+        Me.ReportLayoutEiadaName.Control = Me.EiadaName
+        Me.ReportLayoutEiadaName.ContentVertAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutEiadaName.SizeConstraintsType = DevExpress.XtraLayout.SizeConstraintsType.Custom
+        Me.ReportLayoutEiadaName.MinSize = New System.Drawing.Size(80, 34)
+        Me.ReportLayoutEiadaName.MaxSize = New System.Drawing.Size(0, 34)
+        Me.ReportLayoutEiadaName.Text = "القسم :"
+        Me.ReportLayoutEiadaName.TextLocation = DevExpress.Utils.Locations.Left
+        Me.ReportLayoutEiadaName.TextToControlDistance = 6
+        Me.ReportLayoutEiadaName.AppearanceItemCaption.Options.UseTextOptions = True
+        Me.ReportLayoutEiadaName.AppearanceItemCaption.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Far
+        Me.ReportLayoutEiadaName.AppearanceItemCaption.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutEiadaName.TextAlignMode = DevExpress.XtraLayout.TextAlignModeItem.CustomSize
+        Me.ReportLayoutEiadaName.TextSize = New System.Drawing.Size(88, 18)
+        Me.EiadaName.Properties.Appearance.Options.UseTextOptions = True
+        Me.EiadaName.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.EiadaName.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutEiadaName.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 4, 2, 2)
+        Me.ReportLayoutEiadaName.OptionsTableLayoutItem.RowIndex = 1
+        Me.ReportLayoutEiadaName.OptionsTableLayoutItem.ColumnIndex = 0
+        Me.EiadaName.ToolTip = "القسم"
+        Me.EiadaName.Visible = True
+        Me.ReportDrawerLayout.Controls.Add(Me.DocName)
+        Me.DocName.Dock = System.Windows.Forms.DockStyle.None
+        Me.DocName.Anchor = System.Windows.Forms.AnchorStyles.None
+        Me.DocName.TabIndex = 2
+        Me.DocName.TabStop = True
+        Me.ReportLayoutDocName.Name = "ReportLayoutDocName"
+        Me.ReportLayoutDocName.Control = Me.DocName
+        Me.ReportLayoutDocName.ContentVertAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutDocName.SizeConstraintsType = DevExpress.XtraLayout.SizeConstraintsType.Custom
+        Me.ReportLayoutDocName.MinSize = New System.Drawing.Size(80, 34)
+        Me.ReportLayoutDocName.MaxSize = New System.Drawing.Size(0, 34)
+        Me.ReportLayoutDocName.Text = "الطبيب :"
+        Me.ReportLayoutDocName.TextLocation = DevExpress.Utils.Locations.Left
+        Me.ReportLayoutDocName.TextToControlDistance = 6
+        Me.ReportLayoutDocName.AppearanceItemCaption.Options.UseTextOptions = True
+        Me.ReportLayoutDocName.AppearanceItemCaption.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Far
+        Me.ReportLayoutDocName.AppearanceItemCaption.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutDocName.TextAlignMode = DevExpress.XtraLayout.TextAlignModeItem.CustomSize
+        Me.ReportLayoutDocName.TextSize = New System.Drawing.Size(88, 18)
+        Me.DocName.Properties.Appearance.Options.UseTextOptions = True
+        Me.DocName.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.DocName.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutDocName.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 4, 2, 2)
+        Me.ReportLayoutDocName.OptionsTableLayoutItem.RowIndex = 2
+        Me.ReportLayoutDocName.OptionsTableLayoutItem.ColumnIndex = 0
+        Me.DocName.ToolTip = "الطبيب"
+        Me.DocName.Visible = True
+        Me.ReportPrimaryFilters.Items.AddRange(New DevExpress.XtraLayout.BaseLayoutItem() {Me.ReportLayoutEiadaTypeName, Me.ReportLayoutEiadaName, Me.ReportLayoutDocName})
+        '
+        'ReportAdvancedFilters
+        '
+        Me.ReportAdvancedFilters.Name = "ReportAdvancedFilters"
+        Me.ReportAdvancedFilters.Text = "فلاتر إضافية"
+        Me.ReportAdvancedFilters.TextVisible = True
+        Me.ReportAdvancedFilters.GroupBordersVisible = True
+        Me.ReportAdvancedFilters.Padding = New DevExpress.XtraLayout.Utils.Padding(0, 0, 0, 0)
+        Me.ReportAdvancedFilters.LayoutMode = DevExpress.XtraLayout.Utils.LayoutMode.Table
+        Me.ReportAdvancedFilters.OptionsTableLayoutGroup.ColumnDefinitions.AddRange(New DevExpress.XtraLayout.ColumnDefinition() {New DevExpress.XtraLayout.ColumnDefinition() With {.SizeType = System.Windows.Forms.SizeType.Percent, .Width = 100.0R}})
+        Me.ReportAdvancedFilters.OptionsTableLayoutGroup.RowDefinitions.AddRange(New DevExpress.XtraLayout.RowDefinition() {New DevExpress.XtraLayout.RowDefinition() With {.SizeType = System.Windows.Forms.SizeType.AutoSize, .Height = 34.0R}, New DevExpress.XtraLayout.RowDefinition() With {.SizeType = System.Windows.Forms.SizeType.AutoSize, .Height = 34.0R}, New DevExpress.XtraLayout.RowDefinition() With {.SizeType = System.Windows.Forms.SizeType.AutoSize, .Height = 34.0R}, New DevExpress.XtraLayout.RowDefinition() With {.SizeType = System.Windows.Forms.SizeType.AutoSize, .Height = 34.0R}, New DevExpress.XtraLayout.RowDefinition() With {.SizeType = System.Windows.Forms.SizeType.AutoSize, .Height = 34.0R}, New DevExpress.XtraLayout.RowDefinition() With {.SizeType = System.Windows.Forms.SizeType.AutoSize, .Height = 34.0R}, New DevExpress.XtraLayout.RowDefinition() With {.SizeType = System.Windows.Forms.SizeType.AutoSize, .Height = 34.0R}, New DevExpress.XtraLayout.RowDefinition() With {.SizeType = System.Windows.Forms.SizeType.AutoSize, .Height = 34.0R}})
+        Me.ReportAdvancedFilters.ExpandButtonVisible = True
+        Me.ReportAdvancedFilters.Expanded = False
+        Me.ReportSectionTransaction.Name = "ReportSectionTransaction"
+        Me.ReportSectionTransaction.Text = "المعاملة"
+        Me.ReportSectionTransaction.AppearanceItemCaption.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Bold)
+        Me.ReportSectionTransaction.AppearanceItemCaption.Options.UseFont = True
+        Me.ReportSectionTransaction.AppearanceItemCaption.Options.UseTextOptions = True
+        Me.ReportSectionTransaction.AppearanceItemCaption.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Near
+        Me.ReportSectionTransaction.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 4, 6, 2)
+        Me.ReportSectionTransaction.OptionsTableLayoutItem.RowIndex = 0
+        Me.ReportDrawerLayout.Controls.Add(Me.CmbPayMethod)
+        Me.CmbPayMethod.Dock = System.Windows.Forms.DockStyle.None
+        Me.CmbPayMethod.Anchor = System.Windows.Forms.AnchorStyles.None
+        Me.CmbPayMethod.TabIndex = 3
+        Me.CmbPayMethod.TabStop = True
+        Me.ReportLayoutCmbPayMethod.Name = "ReportLayoutCmbPayMethod"
+        Me.ReportLayoutCmbPayMethod.Control = Me.CmbPayMethod
+        Me.ReportLayoutCmbPayMethod.ContentVertAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutCmbPayMethod.SizeConstraintsType = DevExpress.XtraLayout.SizeConstraintsType.Custom
+        Me.ReportLayoutCmbPayMethod.MinSize = New System.Drawing.Size(80, 34)
+        Me.ReportLayoutCmbPayMethod.MaxSize = New System.Drawing.Size(0, 34)
+        Me.ReportLayoutCmbPayMethod.Text = "طريقة الدفع :"
+        Me.ReportLayoutCmbPayMethod.TextLocation = DevExpress.Utils.Locations.Left
+        Me.ReportLayoutCmbPayMethod.TextToControlDistance = 6
+        Me.ReportLayoutCmbPayMethod.AppearanceItemCaption.Options.UseTextOptions = True
+        Me.ReportLayoutCmbPayMethod.AppearanceItemCaption.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Far
+        Me.ReportLayoutCmbPayMethod.AppearanceItemCaption.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutCmbPayMethod.TextAlignMode = DevExpress.XtraLayout.TextAlignModeItem.CustomSize
+        Me.ReportLayoutCmbPayMethod.TextSize = New System.Drawing.Size(88, 18)
+        Me.CmbPayMethod.Properties.Appearance.Options.UseTextOptions = True
+        Me.CmbPayMethod.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.CmbPayMethod.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutCmbPayMethod.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 4, 2, 2)
+        Me.ReportLayoutCmbPayMethod.OptionsTableLayoutItem.RowIndex = 1
+        Me.ReportLayoutCmbPayMethod.OptionsTableLayoutItem.ColumnIndex = 0
+        Me.CmbPayMethod.ToolTip = "طريقة الدفع"
+        Me.CmbPayMethod.Visible = True
+        Me.ReportDrawerLayout.Controls.Add(Me.ch_private)
+        Me.ch_private.Dock = System.Windows.Forms.DockStyle.None
+        Me.ch_private.Anchor = System.Windows.Forms.AnchorStyles.None
+        Me.ch_private.TabIndex = 4
+        Me.ch_private.TabStop = True
+        Me.ReportLayoutch_private.Name = "ReportLayoutch_private"
+        Me.ReportLayoutch_private.Control = Me.ch_private
+        Me.ReportLayoutch_private.ContentVertAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutch_private.SizeConstraintsType = DevExpress.XtraLayout.SizeConstraintsType.Custom
+        Me.ReportLayoutch_private.MinSize = New System.Drawing.Size(80, 34)
+        Me.ReportLayoutch_private.MaxSize = New System.Drawing.Size(0, 34)
+        Me.ReportLayoutch_private.Text = "خاص :"
+        Me.ReportLayoutch_private.TextLocation = DevExpress.Utils.Locations.Left
+        Me.ReportLayoutch_private.TextVisible = False
+        Me.ch_private.RightToLeft = System.Windows.Forms.RightToLeft.Yes
+        Me.ch_private.Properties.Caption = "خاص"
+        Me.ch_private.Properties.GlyphAlignment = DevExpress.Utils.HorzAlignment.Near
+        Me.ch_private.Properties.ContentAlignment = DevExpress.Utils.HorzAlignment.Near
+        Me.ch_private.Properties.AutoWidth = False
+        Me.ReportLayoutch_private.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 4, 2, 2)
+        Me.ReportLayoutch_private.OptionsTableLayoutItem.RowIndex = 2
+        Me.ReportLayoutch_private.OptionsTableLayoutItem.ColumnIndex = 0
+        Me.ch_private.ToolTip = "خاص"
+        Me.ReportDrawerLayout.Controls.Add(Me.ch_company)
+        Me.ch_company.Dock = System.Windows.Forms.DockStyle.None
+        Me.ch_company.Anchor = System.Windows.Forms.AnchorStyles.None
+        Me.ch_company.TabIndex = 5
+        Me.ch_company.TabStop = True
+        Me.ReportLayoutch_company.Name = "ReportLayoutch_company"
+        Me.ReportLayoutch_company.Control = Me.ch_company
+        Me.ReportLayoutch_company.ContentVertAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutch_company.SizeConstraintsType = DevExpress.XtraLayout.SizeConstraintsType.Custom
+        Me.ReportLayoutch_company.MinSize = New System.Drawing.Size(80, 34)
+        Me.ReportLayoutch_company.MaxSize = New System.Drawing.Size(0, 34)
+        Me.ReportLayoutch_company.Text = "شركة :"
+        Me.ReportLayoutch_company.TextLocation = DevExpress.Utils.Locations.Left
+        Me.ReportLayoutch_company.TextVisible = False
+        Me.ch_company.RightToLeft = System.Windows.Forms.RightToLeft.Yes
+        Me.ch_company.Properties.Caption = "شركة"
+        Me.ch_company.Properties.GlyphAlignment = DevExpress.Utils.HorzAlignment.Near
+        Me.ch_company.Properties.ContentAlignment = DevExpress.Utils.HorzAlignment.Near
+        Me.ch_company.Properties.AutoWidth = False
+        Me.ReportLayoutch_company.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 4, 2, 2)
+        Me.ReportLayoutch_company.OptionsTableLayoutItem.RowIndex = 3
+        Me.ReportLayoutch_company.OptionsTableLayoutItem.ColumnIndex = 0
+        Me.ch_company.ToolTip = "شركة"
+        Me.ReportSectionContext.Name = "ReportSectionContext"
+        Me.ReportSectionContext.Text = "سياق الحركة"
+        Me.ReportSectionContext.AppearanceItemCaption.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Bold)
+        Me.ReportSectionContext.AppearanceItemCaption.Options.UseFont = True
+        Me.ReportSectionContext.AppearanceItemCaption.Options.UseTextOptions = True
+        Me.ReportSectionContext.AppearanceItemCaption.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Near
+        Me.ReportSectionContext.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 4, 6, 2)
+        Me.ReportSectionContext.OptionsTableLayoutItem.RowIndex = 4
+        Me.ReportDrawerLayout.Controls.Add(Me.TreeCostName)
+        Me.TreeCostName.Dock = System.Windows.Forms.DockStyle.None
+        Me.TreeCostName.Anchor = System.Windows.Forms.AnchorStyles.None
+        Me.TreeCostName.TabIndex = 6
+        Me.TreeCostName.TabStop = True
+        Me.ReportLayoutTreeCostName.Name = "ReportLayoutTreeCostName"
+        Me.ReportLayoutTreeCostName.Control = Me.TreeCostName
+        Me.ReportLayoutTreeCostName.ContentVertAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutTreeCostName.SizeConstraintsType = DevExpress.XtraLayout.SizeConstraintsType.Custom
+        Me.ReportLayoutTreeCostName.MinSize = New System.Drawing.Size(80, 34)
+        Me.ReportLayoutTreeCostName.MaxSize = New System.Drawing.Size(0, 34)
+        Me.ReportLayoutTreeCostName.Text = "مركز التكلفة :"
+        Me.ReportLayoutTreeCostName.TextLocation = DevExpress.Utils.Locations.Left
+        Me.ReportLayoutTreeCostName.TextToControlDistance = 6
+        Me.ReportLayoutTreeCostName.AppearanceItemCaption.Options.UseTextOptions = True
+        Me.ReportLayoutTreeCostName.AppearanceItemCaption.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Far
+        Me.ReportLayoutTreeCostName.AppearanceItemCaption.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutTreeCostName.TextAlignMode = DevExpress.XtraLayout.TextAlignModeItem.CustomSize
+        Me.ReportLayoutTreeCostName.TextSize = New System.Drawing.Size(88, 18)
+        Me.TreeCostName.Properties.Appearance.Options.UseTextOptions = True
+        Me.TreeCostName.Properties.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.TreeCostName.Properties.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutTreeCostName.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 4, 2, 2)
+        Me.ReportLayoutTreeCostName.OptionsTableLayoutItem.RowIndex = 5
+        Me.ReportLayoutTreeCostName.OptionsTableLayoutItem.ColumnIndex = 0
+        Me.TreeCostName.ToolTip = "مركز التكلفة"
+        Me.TreeCostName.Visible = True
+        Me.TreeCostName.Controls.Add(Me.BtnSearchTreeCost)
+        Me.BtnSearchTreeCost.Dock = System.Windows.Forms.DockStyle.Left
+        Me.BtnSearchTreeCost.Width = 25
+        Me.BtnSearchTreeCost.Visible = True
+        Me.ReportSectionView.Name = "ReportSectionView"
+        Me.ReportSectionView.Text = "خيارات الطباعة"
+        Me.ReportSectionView.AppearanceItemCaption.Font = New System.Drawing.Font("Segoe UI", 9.0!, System.Drawing.FontStyle.Bold)
+        Me.ReportSectionView.AppearanceItemCaption.Options.UseFont = True
+        Me.ReportSectionView.AppearanceItemCaption.Options.UseTextOptions = True
+        Me.ReportSectionView.AppearanceItemCaption.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Near
+        Me.ReportSectionView.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 4, 6, 2)
+        Me.ReportSectionView.OptionsTableLayoutItem.RowIndex = 6
+        Me.ReportDrawerLayout.Controls.Add(Me.Ch_show_sum)
+        Me.Ch_show_sum.Dock = System.Windows.Forms.DockStyle.None
+        Me.Ch_show_sum.Anchor = System.Windows.Forms.AnchorStyles.None
+        Me.Ch_show_sum.TabIndex = 7
+        Me.Ch_show_sum.TabStop = True
+        Me.ReportLayoutCh_show_sum.Name = "ReportLayoutCh_show_sum"
+        Me.ReportLayoutCh_show_sum.Control = Me.Ch_show_sum
+        Me.ReportLayoutCh_show_sum.ContentVertAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.ReportLayoutCh_show_sum.SizeConstraintsType = DevExpress.XtraLayout.SizeConstraintsType.Custom
+        Me.ReportLayoutCh_show_sum.MinSize = New System.Drawing.Size(80, 34)
+        Me.ReportLayoutCh_show_sum.MaxSize = New System.Drawing.Size(0, 34)
+        Me.ReportLayoutCh_show_sum.Text = "إظهار تفاصيل المجموع :"
+        Me.ReportLayoutCh_show_sum.TextLocation = DevExpress.Utils.Locations.Left
+        Me.ReportLayoutCh_show_sum.TextVisible = False
+        Me.Ch_show_sum.RightToLeft = System.Windows.Forms.RightToLeft.Yes
+        Me.Ch_show_sum.Properties.Caption = "إظهار تفاصيل المجموع"
+        Me.Ch_show_sum.Properties.GlyphAlignment = DevExpress.Utils.HorzAlignment.Near
+        Me.Ch_show_sum.Properties.ContentAlignment = DevExpress.Utils.HorzAlignment.Near
+        Me.Ch_show_sum.Properties.AutoWidth = False
+        Me.ReportLayoutCh_show_sum.Padding = New DevExpress.XtraLayout.Utils.Padding(4, 4, 2, 2)
+        Me.ReportLayoutCh_show_sum.OptionsTableLayoutItem.RowIndex = 7
+        Me.ReportLayoutCh_show_sum.OptionsTableLayoutItem.ColumnIndex = 0
+        Me.Ch_show_sum.ToolTip = "إظهار تفاصيل المجموع"
+        Me.ReportAdvancedFilters.Items.AddRange(New DevExpress.XtraLayout.BaseLayoutItem() {Me.ReportSectionTransaction, Me.ReportLayoutCmbPayMethod, Me.ReportLayoutch_private, Me.ReportLayoutch_company, Me.ReportSectionContext, Me.ReportLayoutTreeCostName, Me.ReportSectionView, Me.ReportLayoutCh_show_sum})
+        '
+        'ReportDrawerSpace
+        '
+        Me.ReportDrawerSpace.Name = "ReportDrawerSpace"
+        Me.ReportDrawerSpace.AllowHotTrack = False
+        Me.ReportDrawerSpace.Size = New System.Drawing.Size(360, 10)
+        '
+        'ReportDrawerRoot
+        '
+        Me.ReportDrawerRoot.Name = "ReportDrawerRoot"
+        Me.ReportDrawerRoot.Text = ""
+        Me.ReportDrawerRoot.TextVisible = False
+        Me.ReportDrawerRoot.GroupBordersVisible = False
+        Me.ReportDrawerRoot.Padding = New DevExpress.XtraLayout.Utils.Padding(12, 12, 4, 4)
+        Me.ReportDrawerRoot.Items.AddRange(New DevExpress.XtraLayout.BaseLayoutItem() {Me.ReportPrimaryFilters, Me.ReportAdvancedFilters, Me.ReportDrawerSpace})
+        Me.ReportDrawerLayout.Name = "ReportDrawerLayout"
+        Me.ReportDrawerLayout.Root = Me.ReportDrawerRoot
+        Me.ReportDrawerLayout.OptionsFocus.EnableAutoTabOrder = False
+        Me.ReportDrawerLayout.AllowCustomization = False
+        Me.ReportDrawerLayout.AutoScroll = False
+        Me.ReportDrawerLayout.AutoSize = True
+        Me.ReportDrawerLayout.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
+        Me.ReportDrawerLayout.RightToLeft = System.Windows.Forms.RightToLeft.Yes
+        Me.ReportDrawerLayout.Dock = System.Windows.Forms.DockStyle.Top
+        Me.ReportDrawerLayout.Size = New System.Drawing.Size(360, 337)
+        '
+        'ReportDrawerViewport
+        '
+        Me.ReportDrawerViewport.Name = "ReportDrawerViewport"
+        Me.ReportDrawerViewport.AutoScroll = True
+        Me.ReportDrawerViewport.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.ReportDrawerViewport.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.ReportDrawerViewport.Size = New System.Drawing.Size(368, 337)
+        Me.ReportDrawerViewport.Controls.Add(Me.ReportDrawerLayout)
+        '
+        'ReportDrawerTitle
+        '
+        Me.ReportDrawerTitle.Name = "ReportDrawerTitle"
+        Me.ReportDrawerTitle.AutoSizeMode = DevExpress.XtraEditors.LabelAutoSizeMode.Default
+        Me.ReportDrawerTitle.Appearance.Font = New System.Drawing.Font("Segoe UI", 10.0!, System.Drawing.FontStyle.Bold)
+        Me.ReportDrawerTitle.Appearance.Options.UseFont = True
+        Me.ReportDrawerTitle.Anchor = System.Windows.Forms.AnchorStyles.Right
+        Me.ReportDrawerTitle.Margin = New System.Windows.Forms.Padding(0)
+        Me.ReportDrawerTitle.Padding = New System.Windows.Forms.Padding(0)
+        Me.ReportDrawerTitle.Text = "فلاتر التقرير"
+        Me.ReportDrawerTitle.Appearance.Options.UseTextOptions = True
+        Me.ReportDrawerTitle.Appearance.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Near
+        Me.ReportDrawerTitle.Appearance.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        '
+        'BtnPinReportFilters
+        '
+        Me.BtnPinReportFilters.Name = "BtnPinReportFilters"
+        Me.BtnPinReportFilters.Text = ""
+        Me.BtnPinReportFilters.AccessibleName = "تثبيت لوحة الفلاتر"
+        Me.BtnPinReportFilters.ToolTip = "إبقاء لوحة الفلاتر مفتوحة عند النقر خارجها"
+        Me.BtnPinReportFilters.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.BtnPinReportFilters.Margin = New System.Windows.Forms.Padding(6, 2, 0, 2)
+        Me.BtnPinReportFilters.Size = New System.Drawing.Size(28, 28)
+        Me.BtnPinReportFilters.PaintStyle = DevExpress.XtraEditors.Controls.PaintStyles.Light
+        Me.BtnPinReportFilters.ImageOptions.SvgImage = CType(resources.GetObject("ReportPinImage"), DevExpress.Utils.Svg.SvgImage)
+        Me.BtnPinReportFilters.ImageOptions.SvgImageSize = New System.Drawing.Size(16, 16)
+        Me.BtnPinReportFilters.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.MiddleCenter
+        Me.BtnPinReportFilters.ImageOptions.ImageToTextAlignment = DevExpress.XtraEditors.ImageAlignToText.None
+        Me.BtnPinReportFilters.ImageOptions.ImageToTextIndent = 0
+        '
+        'ReportDrawerHeaderLayout
+        '
+        Me.ReportDrawerHeaderLayout.Name = "ReportDrawerHeaderLayout"
+        Me.ReportDrawerHeaderLayout.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.ReportDrawerHeaderLayout.RightToLeft = System.Windows.Forms.RightToLeft.Yes
+        Me.ReportDrawerHeaderLayout.Padding = New System.Windows.Forms.Padding(8, 0, 8, 0)
+        Me.ReportDrawerHeaderLayout.Margin = New System.Windows.Forms.Padding(0)
+        Me.ReportDrawerHeaderLayout.ColumnCount = 3
+        Me.ReportDrawerHeaderLayout.RowCount = 1
+        Me.ReportDrawerHeaderLayout.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.AutoSize))
+        Me.ReportDrawerHeaderLayout.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Absolute, 34.0!))
+        Me.ReportDrawerHeaderLayout.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
+        Me.ReportDrawerHeaderLayout.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
+        Me.ReportDrawerHeaderLayout.Controls.Add(Me.ReportDrawerTitle, 0, 0)
+        Me.ReportDrawerHeaderLayout.Controls.Add(Me.BtnPinReportFilters, 1, 0)
+        '
+        'ReportDrawerHeader
+        '
+        Me.ReportDrawerHeader.Name = "ReportDrawerHeader"
+        Me.ReportDrawerHeader.RightToLeft = System.Windows.Forms.RightToLeft.Yes
+        Me.ReportDrawerHeader.BorderStyle = DevExpress.XtraEditors.Controls.BorderStyles.NoBorder
+        Me.ReportDrawerHeader.Dock = System.Windows.Forms.DockStyle.Top
+        Me.ReportDrawerHeader.Size = New System.Drawing.Size(368, 32)
+        Me.ReportDrawerHeader.Controls.Add(Me.ReportDrawerHeaderLayout)
+        '
+        'ReportFilterDrawer
+        '
+        Me.ReportFilterDrawer.Name = "ReportFilterDrawer"
+        Me.ReportFilterDrawer.RightToLeft = System.Windows.Forms.RightToLeft.Yes
+        Me.ReportFilterDrawer.Dock = System.Windows.Forms.DockStyle.Left
+        Me.ReportFilterDrawer.Size = New System.Drawing.Size(384, 384)
+        Me.ReportFilterDrawer.Padding = New System.Windows.Forms.Padding(8, 8, 8, 8)
+        Me.ReportFilterDrawer.Visible = False
+        Me.ReportFilterDrawer.Controls.Add(Me.ReportDrawerViewport)
+        Me.ReportFilterDrawer.Controls.Add(Me.ReportDrawerHeader)
+        Me.ReportResultsHost.Name = "ReportResultsHost"
+        Me.ReportResultsHost.RightToLeft = System.Windows.Forms.RightToLeft.Yes
+        Me.ReportResultsHost.BorderStyle = DevExpress.XtraEditors.Controls.BorderStyles.NoBorder
+        Me.ReportResultsHost.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.ReportResultsHost.Size = New System.Drawing.Size(840, 400)
+        Me.ReportResultsHost.Padding = New System.Windows.Forms.Padding(16, 16, 16, 16)
+        Me.ReportResultsHost.Controls.Add(Me.SideFill)
+        Me.SideFill.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.SideFill.Visible = True
+        Me.ReportResultsHost.Controls.Add(Me.ReportFilterDrawer)
+        Me.PanelControl1.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.PanelControl1.MinimumSize = New System.Drawing.Size(0, 45)
+        Me.PanelControl1.MaximumSize = New System.Drawing.Size(0, 45)
+        Me.PanelControl1.Height = 45
+        Me.btn_Search.Visible = True
+        Me.btn_Search.Dock = System.Windows.Forms.DockStyle.Right
+        Me.btn_Search.Size = New System.Drawing.Size(90, 41)
+        Me.btn_Search.PaintStyle = DevExpress.XtraEditors.Controls.PaintStyles.Light
+        Me.btn_Search.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.MiddleCenter
+        Me.btn_Search.ImageOptions.SvgImageSize = New System.Drawing.Size(24, 24)
+        Me.btn_Search.Text = "بحث"
+        Me.btn_Search.ImageOptions.ImageToTextAlignment = DevExpress.XtraEditors.ImageAlignToText.LeftCenter
+        Me.btn_Search.ImageOptions.ImageToTextIndent = 6
+        Me.btn_Search.ToolTip = "بحث"
+        Me.BtnNew.Visible = True
+        Me.BtnNew.Dock = System.Windows.Forms.DockStyle.Right
+        Me.BtnNew.Size = New System.Drawing.Size(126, 41)
+        Me.BtnNew.PaintStyle = DevExpress.XtraEditors.Controls.PaintStyles.Light
+        Me.BtnNew.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.MiddleCenter
+        Me.BtnNew.ImageOptions.SvgImageSize = New System.Drawing.Size(24, 24)
+        Me.BtnNew.Text = "مسح الفلاتر"
+        Me.BtnNew.ImageOptions.ImageToTextAlignment = DevExpress.XtraEditors.ImageAlignToText.LeftCenter
+        Me.BtnNew.ImageOptions.ImageToTextIndent = 6
+        Me.BtnNew.ToolTip = "مسح الفلاتر (F1)"
+        Me.BtnPrint.Visible = True
+        Me.BtnPrint.Dock = System.Windows.Forms.DockStyle.Right
+        Me.BtnPrint.Size = New System.Drawing.Size(96, 41)
+        Me.BtnPrint.PaintStyle = DevExpress.XtraEditors.Controls.PaintStyles.Light
+        Me.BtnPrint.ImageOptions.Location = DevExpress.XtraEditors.ImageLocation.MiddleCenter
+        Me.BtnPrint.ImageOptions.SvgImageSize = New System.Drawing.Size(24, 24)
+        Me.BtnPrint.Text = "طباعة"
+        Me.BtnPrint.ImageOptions.ImageToTextAlignment = DevExpress.XtraEditors.ImageAlignToText.LeftCenter
+        Me.BtnPrint.ImageOptions.ImageToTextIndent = 6
+        Me.BtnPrint.ToolTip = "طباعة (F2)"
+        Me.PanelControl1.Controls.SetChildIndex(Me.btn_Search, 2)
+        Me.PanelControl1.Controls.SetChildIndex(Me.BtnNew, 1)
+        Me.PanelControl1.Controls.SetChildIndex(Me.BtnPrint, 0)
+        Me.SideTop.Visible = False
+        Me.SideTop.Dock = System.Windows.Forms.DockStyle.None
+        Me.SideTop.Size = New System.Drawing.Size(1, 1)
+        Me.SideRight.Visible = False
+        Me.SideRight.Dock = System.Windows.Forms.DockStyle.None
+        Me.SideRight.Size = New System.Drawing.Size(1, 1)
+        Me.SideLeft.Visible = False
+        Me.SideLeft.Dock = System.Windows.Forms.DockStyle.None
+        Me.SideLeft.Size = New System.Drawing.Size(1, 1)
+        Me.SidePanel1.Visible = False
+        Me.SidePanel1.Dock = System.Windows.Forms.DockStyle.None
+        Me.SidePanel1.Size = New System.Drawing.Size(1, 1)
+        Me.GridView1.FocusRectStyle = DevExpress.XtraGrid.Views.Grid.DrawFocusRectStyle.CellFocus
+        Me.GridView1.OptionsSelection.EnableAppearanceFocusedCell = False
+        Me.GridView1.GroupPanelText = "اسحب عنوان عمود هنا لتجميع النتائج"
+        Me.GridView1.OptionsView.ColumnAutoWidth = True
+        Me.GridView1.OptionsLayout.StoreVisualOptions = False
+        Me.GridView1.HorzScrollVisibility = DevExpress.XtraGrid.Views.Base.ScrollVisibility.Auto
+        Me.GridView1.Appearance.HeaderPanel.Options.UseTextOptions = True
+        Me.GridView1.Appearance.HeaderPanel.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.Appearance.HeaderPanel.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridView1.Appearance.Row.Options.UseTextOptions = True
+        Me.GridView1.Appearance.Row.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.Appearance.Row.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridView1.Appearance.FooterPanel.Options.UseTextOptions = True
+        Me.GridView1.Appearance.FooterPanel.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.Appearance.FooterPanel.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridView1.Appearance.GroupRow.Options.UseTextOptions = True
+        Me.GridView1.Appearance.GroupRow.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.Appearance.GroupRow.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.GridView1.Appearance.GroupFooter.Options.UseTextOptions = True
+        Me.GridView1.Appearance.GroupFooter.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
+        Me.GridView1.Appearance.GroupFooter.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
+        Me.Controls.Add(Me.ReportFilterLayout)
+        Me.Controls.Add(Me.ReportResultsHost)
+        Me.Controls.SetChildIndex(Me.ReportFilterLayout, 1)
+        Me.Controls.SetChildIndex(Me.ReportResultsHost, 0)
+        Me.Controls.Add(Me.PanelControl1)
+        Me.PanelControl1.SendToBack()
+        Me.IconOptions.Image = My.Resources.Resources.OS_png
+        Me.Font = New System.Drawing.Font("Segoe UI", 9.0!)
+        Me.RightToLeft = System.Windows.Forms.RightToLeft.Yes
+        Me.RightToLeftLayout = True
+        Me.KeyPreview = True
+        Me.MinimumSize = New System.Drawing.Size(640, 400)
+        Me.ClientSize = New System.Drawing.Size(840, 540)
+        CType(Me.ReportLayoutCh_show_sum, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportLayoutTreeCostName, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportLayoutch_company, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportLayoutch_private, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportLayoutCmbPayMethod, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportLayoutDocName, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportLayoutEiadaName, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportLayoutEiadaTypeName, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportLayoutCmbAlfatra, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportLayoutToDate, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportLayoutFromDate, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportDrawerSpace, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportAdvancedFilters, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportPrimaryFilters, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportDrawerRoot, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportDrawerLayout, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportDrawerHeader, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportFilterDrawer, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportResultsHost, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportLayoutSummary, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportLayoutFilterButton, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportQuickFilters, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportFilterRoot, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ReportFilterLayout, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ReportDrawerViewport.ResumeLayout(False)
+        Me.ReportDrawerHeader.ResumeLayout(False)
+        Me.ReportFilterDrawer.ResumeLayout(False)
+        Me.ReportResultsHost.ResumeLayout(False)
+        Me.ReportDrawerLayout.ResumeLayout(False)
+        Me.ReportDrawerLayout.PerformLayout()
+        Me.ReportFilterLayout.ResumeLayout(False)
+        Me.WindowState = System.Windows.Forms.FormWindowState.Maximized
+        Me.ResumeLayout(False)
+
+    End Sub
+End Class

@@ -1,0 +1,50 @@
+Partial Class FrmEsal
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents ReceiptReminderCell As TableLayoutPanel
+    Friend WithEvents ReceiptValueLayout As TableLayoutPanel
+    Friend WithEvents ReceiptValueHeader As TableLayoutPanel
+    Friend WithEvents ReceiptBalancePanel As TableLayoutPanel
+    Friend WithEvents ReceiptNoteLayout As TableLayoutPanel
+    Friend WithEvents AccountGridMa As TableLayoutPanel
+    Friend WithEvents AccountGridDa As TableLayoutPanel
+    Friend WithEvents AccountCellMa As TableLayoutPanel
+    Friend WithEvents AccountCellDa As TableLayoutPanel
+    Friend WithEvents HospitalRow As TableLayoutPanel
+    Friend WithEvents PartyName_ma As DevExpress.XtraEditors.ButtonEdit
+    Friend WithEvents PartyName_da As DevExpress.XtraEditors.ButtonEdit
+    Friend WithEvents LabelPartyMa As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelPartyDa As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GroupDa As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents TreeID_da As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeMelsavel_da As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl5 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeName_da As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents GroupMa As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents TreeID_ma As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeMelsavel_ma As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeName_ma As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents DocumentID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DocumentType As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnPrev As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnNext As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SaveTime As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents QaidNote As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DeletedDocumentLable As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents MobileNo As Label
+    Friend WithEvents BtnArsheef As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents FatoraType As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeCostID_da As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeCostName_da As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelBranch As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BranchName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents BranchID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl27 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents AlqemaText As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeCostID_ma As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeCostName_ma As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl3 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents CurrSarf As DevExpress.XtraEditors.TextEdit
+End Class

@@ -1,0 +1,55 @@
+Partial Class FrmEsalHajez
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents AlqemaText As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelBranch As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BranchName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents BranchID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl6 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents EsalAlkhasm As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl8 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GroupQema As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents EsalNote As DevExpress.XtraEditors.MemoEdit
+    Friend WithEvents EsalAlQema As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl9 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeName_ma As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents BtnKashfHesab_da As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents TreeID_da As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl5 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeCostName_ma As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl3 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeID_ma As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeName_da As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents BtnKashfHesab_ma As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents GroupMa As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents TreeCostID_ma As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents GroupDa As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents DocumentWait As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnWaithigEsalMesg As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LabelControl10 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DocumentNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents SaveTime As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnPrev As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnNext As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents QaidID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl13 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnSearchEsal As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents DonDocumentLable As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents DeletedDocumentLable As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LblTitel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ClassificationEditor As SilaDocumentClassificationEditor
+    Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents GroupInVisibleField As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents FatoraMasrofID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents MobileNo As Label
+    Friend WithEvents QaidNote As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DocumentType As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents CustomerMaxMelsavel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraType As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DocumentID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents Del As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SaveUser As DevExpress.XtraEditors.LabelControl
+End Class

@@ -1,0 +1,51 @@
+Partial Class FrmFatora
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents LabelControl32 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ShippingComName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ShippingComID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl38 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraPayShraType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents FatoraDocumentType As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents FatoraPayShraID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents FatoraPayShraName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents XtraTabPageFatoraDetails3 As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents XtraTabPageFatoraDetails4 As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents XtraTabPageLegacyLink As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents GroupControlLegacyLink As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupControl12 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents EstelamType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents GarmetraAmalHarakaType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents GarmetraAmalState As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl37 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GarmetraAmalID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents GarmetraAmalName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents FatoraGarmetraPayShraName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents FatoraGarmetraPayShraID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents FatoraGarmetraDocumentType As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents FatoraGarmetraPayShraType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents GroupEntaj As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents AltahmelQema As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl48 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraTotalMasrof As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl43 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents EntajIDNumber As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnEntajSearchItem As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents EntajItemID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents EntajCurrSar As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl49 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnEntajClearItemDetails_2 As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents EntajSum As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents EntajStoreID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents EntajStoreName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl45 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents EntajKmia As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents EntajUnitID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents EntajFatoraKmia As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl46 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents EntajUnitKmia As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents EntajItemType As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl44 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents EntajItemName As DevExpress.XtraEditors.ButtonEdit
+    Friend WithEvents EntajUnitName As DevExpress.XtraEditors.ComboBoxEdit
+End Class

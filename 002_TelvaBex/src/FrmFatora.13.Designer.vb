@@ -1,0 +1,55 @@
+Partial Class FrmFatora
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents BtnFatoraMasrof2 As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents GroupTree2 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents LblTreeName_2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeID_2 As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeName_2 As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents colItemImage As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents BtnSetSarSarf As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnShowEsalList As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents ItemName As DevExpress.XtraEditors.ButtonEdit
+    Friend WithEvents colItemCurrID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents BarGridEdit As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents GroupControl14 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupControl13 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents LabelControl5 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents XtraTabPageFatoraSearch As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents GridControl7 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView7 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colFatoraID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDocumentDate As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDocumentNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTalabyaID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTreeID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTreeName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colFatoraTotal As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents COLFatoraAlkhasm As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colFatoraAlsafy As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colUserID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colUserName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colFatoraNote As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDocumentWait As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colFatoraType As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTreeName_Mandob As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colShippingComName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents SidePanel1 As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents LabelControl6 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SidePanelShortcut As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents HasMarbleDetails As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BarMarbleDimensions As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarMarblePrint As DevExpress.XtraBars.BarSubItem
+    Friend WithEvents BarMarblePrintCustomer As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarMarblePrintSketch As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarMarblePrintInternal As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarMarbleWagesInternal As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarMarbleHeaderCustomer As DevExpress.XtraBars.BarHeaderItem
+    Friend WithEvents BarMarbleHeaderWorkers As DevExpress.XtraBars.BarHeaderItem
+    Friend WithEvents BarMarbleHeaderManagement As DevExpress.XtraBars.BarHeaderItem
+    Friend WithEvents PopupMarblePrint As DevExpress.XtraBars.PopupMenu
+    Friend WithEvents ClassificationEditor As VelratoDocumentClassificationEditor
+    Friend WithEvents ShortcutDockPanel As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents ItemShortcutPanel As UcItemShortcutPanel
+    Friend WithEvents ShortcutSplitter As DevExpress.XtraEditors.SplitterControl
+End Class

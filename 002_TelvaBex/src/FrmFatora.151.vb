@@ -1,0 +1,1033 @@
+Imports Bunifu.UI.Picker
+Imports System.Data.SqlClient
+Imports System.Threading
+Imports System.Threading.Tasks
+Imports DevExpress.Utils
+Imports DevExpress.XtraEditors
+Imports DevExpress.XtraGrid
+Imports DevExpress.XtraGrid.Columns
+Imports DevExpress.XtraGrid.Views.Base
+Imports DevExpress.XtraGrid.Views.Grid
+Imports Npgsql
+Imports PrivaFen.PostgresDataTypes
+Imports ZaldaTor.Core
+Imports System.ComponentModel
+Imports System.Collections.Generic
+Imports System.Data
+Imports System
+Imports System.Text.Json
+Imports System.Net.Http
+Imports System.Globalization
+Imports System.Net.Http.Headers
+
+Partial Public Class FrmFatora
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Partial Friend NotInheritable Class awq
+
+        Public uuq As GridView
+
+        Public uur As aws
+
+        Friend Sub uuu(sender As Object, args As EventArgs)
+            ' Commit the open cell editor and the current row first, so a value still being typed
+            ' reaches the bound list; without this a negative entry in the active cell would pass
+            ' the check below.
+            uuq.CloseEditor()
+            uuq.UpdateCurrentRow()
+            ' Only strictly negative quantities block; zero is accepted. On a block the dialog
+            ' stays open with no DialogResult set.
+            If uur.uux.uuv.Any(Function(line) line.ActualQuantity < 0D) Then
+                XtraMessageBox.Show(uur.uuw, "كميات الخامات لا تكون سالبة.", "تفصيل الخامات")
+                Return
+            End If
+
+            uur.uuw.DialogResult = System.Windows.Forms.DialogResult.OK
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class awr
+
+        Public uuv As BindingList(Of SilaManufacturingContributionUiRow)
+
+        ''' <summary>
+        ''' Copies only uuv; any other field must be assigned after copying.
+        ''' </summary>
+        Public Sub New(other As awr)
+            If other IsNot Nothing Then
+                uuv = other.uuv
+            End If
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class aws
+
+        Public uuw As XtraForm
+
+        Public uux As awr
+
+        ''' <summary>
+        ''' Copies uuw but not uux, so uux must be set separately before uuu reads it.
+        ''' </summary>
+        Public Sub New(other As aws)
+            If other IsNot Nothing Then
+                uuw = other.uuw
+            End If
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class awt
+
+        Public uuy As String
+
+        Public uuz As Long
+
+        Public uva As Long
+
+        Friend Function uvb() As SilaManufacturingRevisionResult
+            Return SilaInvoiceDocumentPostingService.ReadManufacturingRevision(uuy, uuz, uva)
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class awu
+
+        Public uvc As String
+
+        Public uvd As String
+
+        Public uve As awt
+
+        Friend Function uvf() As SilaManufacturingRevisionResult
+            Return SilaInvoiceDocumentPostingService.BeginManufacturingRevision(uve.uuy, uve.uuz, uve.uva, uvc, uvd, Nothing)
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class awv
+
+        Public uvg As String
+
+        Public uvh As Long
+
+        Public uvi As Long
+
+        Public uvj As Boolean
+
+        Public uvk As Long
+
+        Public uvl As String
+
+        Public uvm As String
+
+        Public uvn As FrmFatora
+
+        ''' <summary>
+        ''' Copies every field except uvn, which uvo needs and must be set afterwards.
+        ''' </summary>
+        Public Sub New(other As awv)
+            If other IsNot Nothing Then
+                uvg = other.uvg
+                uvh = other.uvh
+                uvi = other.uvi
+                uvj = other.uvj
+                uvk = other.uvk
+                uvl = other.uvl
+                uvm = other.uvm
+            End If
+        End Sub
+
+        Friend Function uvo() As SilaInvoicePostingResult
+            Return SilaInvoiceDocumentPostingService.ReadManufacturingCorrectionResult(
+                uvg,
+                uvh,
+                uvi,
+                uvn._manufacturingEffectPendingBook,
+                uvn._manufacturingEffectPendingRevision,
+                uvn._manufacturingEffectPendingApproved)
+        End Function
+
+        Friend Function uvp() As SilaInventoryValuationPreview
+            Return SilaInvoiceDocumentPostingService.PreviewManufacturingCorrection(uvg, uvh, uvi, uvj)
+        End Function
+
+        Friend Function uvq() As DataTable
+            Return SilaInvoiceDocumentPostingService.ManufacturingCorrectionBooks(uvg, uvh, uvi, uvj)
+        End Function
+
+        ''' <summary>
+        ''' Exact match on SheetID; CLng throws if the column holds DBNull.
+        ''' </summary>
+        Friend Function uvr(row As DataRow) As Boolean
+            Return CLng(row("SheetID")) = uvk
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class aww
+
+        Public uvs As SilaInvoicePostingResult
+
+        Public uvt As awv
+
+        ''' <summary>
+        ''' Copies uvs only; uvt must be assigned before uvu runs.
+        ''' </summary>
+        Public Sub New(other As aww)
+            If other IsNot Nothing Then
+                uvs = other.uvs
+            End If
+        End Sub
+
+        Friend Function uvu() As SilaInvoicePostingResult
+            Return SilaInvoiceDocumentPostingService.ReadManufacturingCorrectionPublication(uvt.uvg, uvt.uvh, uvt.uvi, uvs)
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class awx
+
+        Public uvv As Long
+
+        Public uvw As awv
+
+        ''' <summary>
+        ''' Copies uvv only; uvw must be assigned before uvx runs.
+        ''' </summary>
+        Public Sub New(other As awx)
+            If other IsNot Nothing Then
+                uvv = other.uvv
+            End If
+        End Sub
+
+        Friend Function uvx() As SilaInvoicePostingResult
+            Return SilaInvoiceDocumentPostingService.SaveManufacturingCorrection(
+                uvw.uvg,
+                uvw.uvh,
+                uvw.uvi,
+                uvw.uvk,
+                uvw.uvj,
+                uvw.uvl,
+                uvw.uvm,
+                uvv,
+                Nothing)
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class awy
+
+        Public uvy As Long
+
+        Public uvz As Func(Of SilaMarbleServiceDefinition, Boolean)
+
+        Public Sub New(other As awy)
+            If other IsNot Nothing Then
+                uvy = other.uvy
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Only enabled definitions match, so a disabled service with the same ID counts as absent.
+        ''' </summary>
+        Friend Function uwa(definition As SilaMarbleServiceDefinition) As Boolean
+            Return definition.ServiceItemID = uvy AndAlso definition.Enabled
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class awz
+
+        Public uwb As String
+
+        Public uwc As Long
+
+        Public uwd As Long
+
+        Public uwe As Boolean
+
+        Public uwf As Object
+
+        Friend Function uwg() As SilaInventoryValuationPreview
+            ' uwf is held as Object and converted with CBool only here, so a value that cannot
+            ' become Boolean fails at this call, not when assigned.
+            Return SilaInventoryValuationReplayService.Preview(uwb, uwc, uwd, uwe, CBool(uwf))
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class axa
+
+        Public uwh As Long
+
+        Friend Function uwi(row As DataRow) As Boolean
+            ' Convert.ToInt64 throws on a DBNull "no" value.
+            Return Convert.ToInt64(row("no")) = uwh
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class axb
+
+        Public uwj As GridView
+
+        Public Sub New(other As axb)
+            If other IsNot Nothing Then
+                uwj = other.uwj
+            End If
+        End Sub
+
+        Friend Sub uwk(sender As Object, e As CustomColumnDisplayTextEventArgs)
+            ' Only the two amount columns change, and only on rows whose Component text starts
+            ' with the given prefix (ordinal, exact code points). These show six decimals, e.g.
+            ' 12.5 as "12.500000"; other rows keep the default text.
+            If e.Column.FieldName = "OldAmount" OrElse e.Column.FieldName = "NewAmount" Then
+                Dim componentText As String = Convert.ToString(uwj.GetListSourceRowCellValue(e.ListSourceRowIndex, "Component"))
+                ' Null or DBNull values keep the default text, so Convert.ToDecimal never sees
+                ' them.
+                If componentText.StartsWith("سعر الناتج", StringComparison.Ordinal) AndAlso e.Value IsNot Nothing AndAlso e.Value IsNot DBNull.Value Then
+                    e.DisplayText = Convert.ToDecimal(e.Value).ToString("n6")
+                End If
+            End If
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class axc
+
+        Public uwl As String
+
+        Public uwm As axd
+
+        Public Sub New(other As axc)
+            If other IsNot Nothing Then
+                uwl = other.uwl
+            End If
+        End Sub
+
+        Friend Sub uwn(sender As Object, e As EventArgs)
+            uwm.uwp.OpenManufacturingItemShortcut(uwl, uwm.uwo.Output.ItemID, uwm.uwo.Output.ItemName)
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class axd
+
+        Public uwo As SilaManufacturingProductUiRow
+
+        Public uwp As FrmFatora
+
+        Public Sub New(other As axd)
+            If other IsNot Nothing Then
+                uwo = other.uwo
+            End If
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class axe
+
+        Public uwq As DataRow
+
+        Public uwr As SilaMarbleFactoryService
+
+        Public uws As SilaMarbleGroupDraft
+
+        Friend Function uwt(name As String) As Decimal
+            ' A missing column or a null value reads as 0, never as an error.
+            Return If(uwq.Table.Columns.Contains(name) AndAlso Not uwq.IsNull(name), CDec(OBJ.ToDec(uwq(name), Nothing)), 0D)
+        End Function
+
+        Friend Function uwu() As Decimal()
+            Return uwr.LoadSlabDimensions(uws.SourceBarcodeID)
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class axf
+
+        Public uwv As SilaMarbleFactoryService
+
+        Public uww As Long
+
+        Public uwx As Long
+
+        Public uwy As Long
+
+        Public uwz As Decimal
+
+        Public uxa As String
+
+        Public uxb As Object
+
+        Public Sub New(other As axf)
+            If other IsNot Nothing Then
+                uwv = other.uwv
+                uww = other.uww
+                uwx = other.uwx
+                uwy = other.uwy
+                uwz = other.uwz
+                uxa = other.uxa
+                uxb = other.uxb
+            End If
+        End Sub
+
+        Friend Function uxc() As SilaMarbleCatalog
+            Return uwv.LoadCatalog(False)
+        End Function
+
+        Friend Function uxd() As SilaMarbleGroupDraft
+            Return uwv.LoadGroupForLine(uww, uwx, uwy)
+        End Function
+
+        Friend Function uxe(definition As SilaMarbleServiceDefinition) As SilaMarbleServiceDefinition
+            ' Builds a new definition, so the source is left unchanged. Every field is copied
+            ' except SellingPrice, which is divided by uwz and rounded to 3 places away from zero.
+            ' For example, 100 / 3.75 = 26.6666… becomes 26.667, and a midpoint such as 1.2345
+            ' becomes 1.235. If uwz is 0, Decimal division throws.
+            Return New SilaMarbleServiceDefinition() With {
+                    .ServiceItemID = definition.ServiceItemID,
+                    .ServiceName = definition.ServiceName,
+                    .SalesUnit = definition.SalesUnit,
+                    .Enabled = definition.Enabled,
+                    .Category = definition.Category,
+                    .SellingPrice = Math.Round(definition.SellingPrice / uwz, 3, MidpointRounding.AwayFromZero)
+                }
+        End Function
+
+        Friend Function uxf() As String
+            ' uxb is held as Object and narrowed to Integer only at call time.
+            Return SilaInvoiceDocumentPostingService.CaptureSnapshot(uxa, uww, uwx, CType(uxb, Integer))
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class axg
+
+        Public uxg As Long
+
+        Public uxh As axf
+
+        Public Sub New(other As axg)
+            If other IsNot Nothing Then
+                uxg = other.uxg
+            End If
+        End Sub
+
+        Friend Function uxi(definition As SilaMarbleServiceDefinition) As Boolean
+            Return definition.ServiceItemID = uxg AndAlso definition.Enabled
+        End Function
+
+        Friend Function uxj() As List(Of SilaMarbleCutWageOption)
+            Return uxh.uwv.LoadCutWageOptions(uxg)
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class axh
+
+        Public uxk As List(Of Long)
+
+        Public uxl As axg
+
+        Public Sub New(other As axh)
+            If other IsNot Nothing Then
+                uxk = other.uxk
+            End If
+        End Sub
+
+        Friend Function uxm() As Dictionary(Of Long, SilaMarbleGroupDraft)
+            Return uxl.uxh.uwv.LoadGroupsForLines(uxl.uxh.uww, uxl.uxh.uwx, uxk)
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class axi
+
+        Public uxn As Dictionary(Of Guid, String)
+
+        Public uxo As Dictionary(Of Guid, String)
+
+        Public uxp As axg
+
+        Public Sub New(other As axi)
+            If other IsNot Nothing Then
+                uxn = other.uxn
+                uxo = other.uxo
+            End If
+        End Sub
+
+        Friend Sub uxq()
+            uxp.uxh.uwv.SaveSketchNotes(uxp.uxh.uww, uxp.uxh.uwx, uxn, uxo)
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class axj
+
+        Public uxr As SilaMarbleGroupDraft
+
+        Public uxs As axg
+
+        Public Sub New(other As axj)
+            If other IsNot Nothing Then
+                uxr = other.uxr
+            End If
+        End Sub
+
+        Friend Function uxt() As SilaMarbleSaveResult
+            Return uxs.uxh.uwv.SaveGroup(uxr, Nothing)
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class axk
+
+        Public uxu As List(Of SilaMarbleGroupDraft)
+
+        Public uxv As axg
+
+        Public Sub New(other As axk)
+            If other IsNot Nothing Then
+                uxu = other.uxu
+            End If
+        End Sub
+
+        Friend Function uxw() As List(Of SilaMarbleSaveResult)
+            Return uxv.uxh.uwv.SaveGroups(uxu, Nothing)
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class axl
+
+        Public uxx As String
+
+        Public uxy As Long
+
+        Public uxz As Long
+
+        Public uya As Object
+
+        Friend Function uyb() As String
+            Return SilaInvoiceDocumentPostingService.CaptureSnapshot(uxx, uxy, uxz, CType(uya, Integer))
+        End Function
+
+    End Class
+
+    Partial Friend NotInheritable Class axm
+
+        Public uyd As SilaSalesInvoicePosting
+
+        Public uye As FrmFatora
+
+        Friend Sub uyf()
+            ' Clears the atomic-posting flag only if the active posting context is the same
+            ' invoice, document type and connection string. A completion for another posting
+            ' leaves the flag set.
+            If uye._activeSalesPostingContext IsNot Nothing AndAlso
+               uye._activeSalesPostingContext.FatoraID = uyc.FatoraID AndAlso
+               uye._activeSalesPostingContext.DocumentType = uyc.DocumentType AndAlso
+               uye._activeSalesPostingContext.ConnectionString = uyc.ConnectionString Then
+                uye._atomicSalesPostingActive = False
+            End If
+
+            ' The form's fields change only if it still shows this journal's context, so a late
+            ' completion does not overwrite an invoice the user has since opened.
+            If uye.IsFatoraJournalContextCurrent(uyc) Then
+                uye._atomicSalesPostingActive = False
+                ' The Using block ends the programmatic update even if an assignment inside it
+                ' throws.
+                Using uye.BeginProgrammaticUpdate(False)
+                    ' InvariantCulture keeps the ID text free of culture-specific formatting.
+                    uye.QaidID.Text = uyd.CommittedQaidID.ToString(CultureInfo.InvariantCulture)
+                    ' Success path: the wait marker is set to "0", the waiting button is hidden
+                    ' and the invoice is marked clean. The failure path in axn does the reverse.
+                    uye.DocumentWait.Text = "0"
+                End Using
+
+                ' Both stamps take the committed stamp, so later checks against either one see the
+                ' posted version.
+                uye._invoiceOrderStamp = uyd.CommittedStamp
+                uye._salesReadStamp = uyd.CommittedStamp
+                uye.BtnWaithigFatoraMesg.Visible = False
+                uye.is_Dirty = False
+                uye.RefreshInvoiceCommands()
+            End If
+        End Sub
+
+    End Class
+
+    Partial Friend NotInheritable Class axn
+
+        Public uyh As FrmFatora
+
+        Friend Sub uyi()
+            If uyh._activeSalesPostingContext IsNot Nothing AndAlso
+               uyh._activeSalesPostingContext.FatoraID = uyg.FatoraID AndAlso
+               uyh._activeSalesPostingContext.DocumentType = uyg.DocumentType AndAlso
+               uyh._activeSalesPostingContext.ConnectionString = uyg.ConnectionString Then
+                uyh._atomicSalesPostingActive = False
+            End If
+
+            If uyh.IsFatoraJournalContextCurrent(uyg) Then
+                uyh._atomicSalesPostingActive = False
+                Using uyh.BeginProgrammaticUpdate(False)
+                    ' Failure path: the wait marker becomes "1" and the invoice is marked dirty,
+                    ' so it still counts as pending.
+                    uyh.DocumentWait.Text = "1"
+                End Using
+
+                uyh.BtnWaithigFatoraMesg.Visible = True
+                uyh.is_Dirty = True
+                uyh.RefreshInvoiceCommands()
+            End If
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class axo
+
+        Public uyj As LabelControl
+
+        Public uyk As BaseEdit
+
+        Public uyl As FrmFatora
+
+        Public Sub New(other As axo)
+            If other IsNot Nothing Then
+                uyj = other.uyj
+                uyk = other.uyk
+            End If
+        End Sub
+
+        Friend Sub uym(s As Object, a As EventArgs)
+            uyl.ApplyEntryName(uyj, uyk)
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class axp
+
+        Public uyn As SilaMarbleFactoryService
+
+        Public uyo As axq
+
+        Friend Function uyp() As Boolean
+            Return uyn.RemoveInvoiceLine(uyo.uyq, uyo.uyr, uyo.uys, Nothing)
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class axq
+
+        Public uyq As Long
+
+        Public uyr As Long
+
+        Public uys As Long
+
+    End Class
+
+    Friend NotInheritable Class axr
+
+        Public uyt As SilaMarbleFactoryService
+
+        Public uyu As Long
+
+        Public uyv As Long
+
+        Friend Sub uyw()
+            uyt.ClearInvoiceLines(uyu, uyv, Nothing)
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class axs
+
+        Public uyx As Control
+
+        Public uyy As Boolean
+
+        Public uyz As TextEdit
+
+        Public uza As Integer
+
+        Public uzb As String
+
+        Public uzc As FrmFatora
+
+        Public uzd As Func(Of Control)
+
+        Friend Function uze() As Control
+            Return uzc.EntryExpectedStop(uyx, uyy)
+        End Function
+
+        Friend Sub uzf()
+            ' Redirects only if the form is alive, the control still holds focus and the editor is
+            ' unchanged since the snapshot: no selection, caret at uza, same text (ordinal). Any
+            ' keystroke or caret move cancels it.
+            If Not uzc.IsDisposed AndAlso
+               Not uzc.Disposing AndAlso
+               uyx.ContainsFocus AndAlso
+               uyz.SelectionLength = 0 AndAlso
+               uyz.SelectionStart = uza AndAlso
+               String.Equals(uyz.Text, uzb, StringComparison.Ordinal) AndAlso
+               Not uzc.HasPendingItemEntry() Then
+                ' The delegate is created on first use and reused afterwards.
+                If uzd Is Nothing Then
+                    uzd = AddressOf uzg
+                End If
+                uzc.QueueEntryRedirect(uyx, uzd)
+            End If
+        End Sub
+
+        Friend Function uzg() As Control
+            Return uzc.EntryExpectedStop(uyx, uyy)
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class axt
+
+        Public uzh As Control
+
+        Public uzi As Func(Of Control)
+
+        Public uzj As FrmFatora
+
+        Friend Sub uzk()
+            uzj.EntryRunRedirect(uzh, uzi)
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class axu
+
+        Public uzl As System.Windows.Forms.Timer
+
+        Public uzm As axv
+
+        Friend Sub uzn(sender As Object, e As EventArgs)
+            uzo()
+        End Sub
+
+        Friend Sub uzo()
+            ' Stop and dispose the timer before retrying, so each timer fires once. Every retry
+            ' passes an attempt count one higher than before.
+            uzl.Stop()
+            uzl.Dispose()
+            uzm.uzs.EntryRunRedirect(uzm.uzp, uzm.uzq, 1 + uzm.uzr)
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class axv
+
+        Public uzp As Control
+
+        Public uzq As Func(Of Control)
+
+        Public uzr As Integer
+
+        Public uzs As FrmFatora
+
+    End Class
+
+    Friend NotInheritable Class axw
+
+        Public uzt As Control
+
+        Public uzu As Integer
+
+        Public uzv As Boolean
+
+        Public uzw As FrmFatora
+
+        Friend Sub uzx()
+            ' Cleared first, so a new hop can be queued even when focus has already left and
+            ' nothing moves.
+            uzw._entryHopQueued = False
+            If Not uzw.IsDisposed AndAlso
+               Not uzw.Disposing AndAlso
+               uzt.ContainsFocus Then
+                ' Fallback order: the next stop in direction uzv, then the opposite direction,
+                ' then ItemBarcode.
+                Dim nextStop As Control = uzw.EntryNextAvailableStop(uzu, uzv)
+                If nextStop Is Nothing Then
+                    nextStop = uzw.EntryNextAvailableStop(uzu, Not uzv)
+                End If
+
+                If nextStop Is Nothing Then
+                    nextStop = uzw.ItemBarcode
+                End If
+
+                ' If the chosen stop cannot take focus, focus stays where it is.
+                If nextStop.CanFocus Then
+                    nextStop.Select()
+                End If
+            End If
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class axx
+
+        Public uzy As Integer
+
+        Public uzz As FrmFatora
+
+        Friend Sub vaa()
+            uzz.EntryOpenMarbleAt(uzy)
+        End Sub
+
+        Friend Sub vab()
+            uzz.EntryDeleteLineAt(uzy)
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class axy
+
+        Public vac As SilaInvoiceApprovalEntry
+
+        Public vad As FrmFatora
+
+        Friend Sub vae(completed As Task)
+            ' The cast throws InvalidCastException unless the task is a Task(Of String).
+            vad.OnApproveNoWaitPostingCompleted(vac, CType(completed, Task(Of String)))
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class axz
+
+        Public vaf As SynchronizationContext
+
+        Public vag As String
+
+        Public vah As String
+
+        Public vai As String
+
+        Public vaj As FrmFatora
+
+        Friend Sub vak()
+            vaj.ScanApprovalLeftovers(vaf, vag, vah, vai)
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class aya
+
+        Public vam As List(Of SilaInvoiceApprovalLeftover)
+
+        Public Sub New(other As aya)
+            If other IsNot Nothing Then
+                vam = other.vam
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' The Object parameter lets this run as a posted callback; the state is ignored.
+        ''' </summary>
+        Friend Sub van(state As Object)
+            vao()
+        End Sub
+
+        Friend Sub vao()
+            FrmApprovalAlert.ReportLeftoverDrafts(vam)
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class ayb
+
+        Public vap As String
+
+        Public vaq As Long
+
+        Public vas As Long
+
+        Public vat As Long
+
+        Public vau As Decimal
+
+        Public vav As Long
+
+        Public vaw As String
+
+        Public vax As Long
+
+        Public vay As Decimal
+
+        Public vaz As FrmFatora
+
+        Friend Function vba() As Object
+            ' Returns True only if the form is alive and nothing has changed since capture:
+            ' connection string, invoice ID, document type, currency ID, rate, user and scope. Any
+            ' difference means results read with the captured values no longer match the form.
+            Return Not vaz.IsDisposed AndAlso
+                   Not vaz.Disposing AndAlso
+                   OBJ IsNot Nothing AndAlso
+                   OBJ.SQLconn IsNot Nothing AndAlso
+                   String.Equals(vap, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) AndAlso
+                   vaq = CType(OBJ.ToDec(vaz.FatoraID.Text, Nothing), Long) AndAlso
+                   vas = vaz.DocumentType_Sheet AndAlso
+                   vat = CType(OBJ.ToDec(vaz.CurrID.Text, Nothing), Long) AndAlso
+                   vau = CType(OBJ.ToDec(vaz.CurrSarf.Text, Nothing), Decimal) AndAlso
+                   vav = SilaWorkspaceAuthorizationService.CurrentUserNumber() AndAlso
+                   String.Equals(vaw, SilaWorkspaceAuthorizationService.CurrentScopeIdentity(), StringComparison.Ordinal)
+        End Function
+
+        Friend Function vbb() As DataTable
+            ' Parameterized on invoice and sheet. The LEFT JOIN keeps the invoice row when its
+            ' currency is missing; CurrName is then DBNull. An unknown invoice gives zero rows.
+            Return SilaReadOnlyDataLoader.ExecuteDataTableWithConnection(
+                    "SELECT f.CurrID,f.CurrSarf,c.CurrName FROM dbo.TblFatora f " &
+                    "LEFT JOIN dbo.TblCurrency c ON c.CurrID=f.CurrID " &
+                    "WHERE f.FatoraID=@invoice AND f.DocumentType=@sheet",
+                    InvoiceMinimumRowHeight,
+                    vap,
+                    New SqlParameter("@invoice", vaq),
+                    New SqlParameter("@sheet", vas))
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class ayc
+
+        Public vbc As SilaMarbleFactoryService
+
+        Public vbd As ayb
+
+        Friend Sub vbe()
+            vbc.ChangeInvoiceCurrency(vbd.vaq, vbd.vas, vbd.vax, vbd.vay, vbd.vat, vbd.vau, Nothing)
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class ayd
+
+        Public vbf As Long
+
+        Public vbg As Long
+
+        Public vbh As FrmFatora
+
+        Friend Sub vbi()
+            SilaBranchBookNotice.ShowOnce(vbh, vbf, vbg, vbh.SaveStatus, Nothing)
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class aye
+
+        Public vbj As KeyValuePair(Of Long, Decimal)
+
+        Public Sub New(other As aye)
+            If other IsNot Nothing Then
+                vbj = other.vbj
+            End If
+        End Sub
+
+        Friend Function vbk(r As DataRow) As Boolean
+            ' Deleted rows are skipped before IDNumber is read, because reading a deleted row's
+            ' field throws DeletedRowInaccessibleException.
+            Return r.RowState <> DataRowState.Deleted AndAlso CLng(r("IDNumber")) = vbj.Key
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class ayf
+
+        Public vbl As Integer
+
+        Public vbm As FrmFatora
+
+        Public Sub New(other As ayf)
+            If other IsNot Nothing Then
+                vbl = other.vbl
+            End If
+        End Sub
+
+        Friend Sub vbn(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs)
+            ' Clicks change the mode only when expense editing is allowed and FormType_Number is 2
+            ' or 4; otherwise they are ignored.
+            If vbm.InvoiceExpenseCanEdit() AndAlso (vbm.FormType_Number = 2 OrElse vbm.FormType_Number = 4) Then
+                vbm._expenseMode.SelectedIndex = vbl
+            End If
+        End Sub
+
+    End Class
+
+    Friend NotInheritable Class ayg
+
+        Public vbo As SilaMarbleFactoryService
+
+        Public vbp As Long
+
+        Public vbq As Long
+
+        Public vbr As Boolean
+
+        Public vbs As Boolean
+
+        Public vbt As Boolean
+
+        Public vbu As Action
+
+        Public vbv As Decimal
+
+        Public vbw As String
+
+        Public vbx As ayh
+
+        Friend Function vby() As SilaMarbleInvoicePrintSnapshot
+            Return vbo.ReadInvoicePrintSnapshot(
+                vbp,
+                vbq,
+                vbx.vca = SilaMarblePrintMode.InternalWorkerPay,
+                vbx.vcb OrElse (vbx.vca = SilaMarblePrintMode.InternalWorkerPay AndAlso SilaMarbleRuntime.CanViewSalePrices()),
+                vbr,
+                vbs,
+                vbt)
+        End Function
+
+        Friend Function vbz() As DataTable
+            ' vbu runs before the branch info is read.
+            vbu.Invoke()
+            Return SilaBranchInfoProvider.ReadInfoCaptured(vbv, vbw)
+        End Function
+
+    End Class
+
+    Friend NotInheritable Class ayh
+
+        Public vca As SilaMarblePrintMode
+
+        Public vcb As Boolean
+
+    End Class
+
+    Friend NotInheritable Class ayi
+
+        Public vcc As DevExpress.XtraGrid.GridSummaryItem
+
+        Friend Function vcd(row As DataRow) As Boolean
+            ' Skips deleted rows, whose fields cannot be read, and rows where the summary field is
+            ' null.
+            Return row.RowState <> DataRowState.Deleted AndAlso Not row.IsNull(vcc.FieldName)
+        End Function
+
+        Friend Function vce(row As DataRow) As Decimal
+            ' No null check here: call only on rows that pass vcd.
+            Return Convert.ToDecimal(row(vcc.FieldName))
+        End Function
+
+    End Class
+
+End Class

@@ -1,0 +1,1181 @@
+Partial Public Class FrmFatora
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Partial Friend NotInheritable Class azy
+
+        ''' <summary>
+        ''' Posts the journal for document vlh of type vli under QaidID vlp. It drops the old legs,
+        ''' writes debit and credit legs for the branch chosen by vlj, then either commits the batch
+        ''' (vlq) or recomputes the touched account balances. Every exit runs the Finally blocks
+        ''' below, including each early Exit Sub after a failed leg. Those blocks restore the thread
+        ''' cultures and, on an uncommitted vlq run, suspend the posting.
+        ''' </summary>
+        Friend Sub vnw()
+            ' These cultures are captured before anything else so the innermost Finally can put
+            ' them back. The thread keeps running other work after this method, whatever way it
+            ' leaves.
+            Dim previousNumberCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+            Dim previousUiCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentUICulture
+            Try
+                ' Decimals joined into SQL text with & are formatted by the current culture. So
+                ' vlk has to be in force before the DELETE and SELECT strings below are built, or
+                ' the separators in those numbers follow whatever culture the thread had.
+                Threading.Thread.CurrentThread.CurrentCulture = vlk
+                Threading.Thread.CurrentThread.CurrentUICulture = vll
+                ' GetAwaiter().GetResult() blocks until vln finishes and rethrows its own
+                ' exception, not an AggregateException. That lets the Catch below see the real
+                ' failure. vlm is later stored as the committed snapshot and passed to the
+                ' suspension call, so it must be set before any leg is written.
+                vlm = vln.GetAwaiter().GetResult()
+
+                Dim MySQL As String
+                Dim RES As String = ""
+
+                ' With vlo.SuppressJournal set, no legs are deleted or written. The commit,
+                ' balance and UI steps after this block still run.
+                If vlo Is Nothing OrElse Not vlo.SuppressJournal Then
+                    ' Matches on document id and type, or on the QaidID alone. This removes legs
+                    ' left under this document as well as any still under vlp, so a repost does
+                    ' not add to an old set.
+                    MySQL = "DELETE FROM TblQaid WHERE (DocumentID=" & vlr.ToDec(vlh, Nothing) & "  AND DocumentType=" & vlr.ToDec(vli, Nothing) & ") OR QaidID=" & vlr.ToDec(vlp, Nothing)
+                    ' When vlq is set, the DELETE is not run here. RES stays empty, so the check
+                    ' below passes.
+                    If Not vlq Then
+                        RES = vlr.SqlCommand(MySQL, False)
+                    End If
+                    ' Every write below follows the same rule: an empty RES means success, and any
+                    ' other text is the failure. That text is shown and the method leaves at once.
+                    ' In a vlq run, vnm is still False then, so the Finally treats the run as
+                    ' uncommitted.
+                    If RES <> "" Then
+                        FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                        Exit Sub
+
+                    End If
+
+                    ' vlj picks the leg layout. The handled values are 1, 3, 2, 4, 6, 10, 14, 15
+                    ' and 16. Any other value writes no legs but still reaches the commit and
+                    ' balance steps.
+                    If vlj = 1 Then
+                        ' Both vls and vlt must be nonzero for the amount to be split into two
+                        ' debits, on vlu for vly and on vls for vlt. Otherwise a single debit of
+                        ' vmf goes to vlu.
+                        If vls <> 0 AndAlso vlt <> 0 Then
+                            ' Each base amount is the currency amount times the rate vlz. For
+                            ' example, Currma 100 at vlz 3.75 gives ma 375. The same product is
+                            ' used in every leg below.
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                                    vlr.ToDec(vlx, Nothing)}, {"Currma", vly}, {"Currda", 0}, {"ma", vly * vlr.ToDec(vlz, Nothing)},
+                                {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+
+                            End If
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vls},
+                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                                vlr.ToDec(vlx, Nothing)}, {"Currma", vlt}, {"Currda", 0}, {"ma", vlt * vlr.ToDec(vlz, Nothing)}, {"da", 0},
+                                {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+
+                            End If
+                        Else
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                                vlr.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * vlr.ToDec(vlz, Nothing)}, {"da", 0},
+                                {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+                        End If
+
+                        ' When vmg is 1 and vmh is nonzero, vmh replaces the credit account vmi.
+                        ' vmj records that the override happened, so vny is invoked from the
+                        ' Finally.
+                        If vmg = 1 And vmh <> 0 Then
+                            vmi = vmh
+                            vmj = True
+                        End If
+
+                        ' A zero vmi writes no credit leg, even though the debit legs above were
+                        ' written.
+                        If vmi <> 0 Then
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vmi},
+                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
+                                {"da", vmk * vlr.ToDec(vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb},
+                                {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+                        End If
+                        ' vml is a number tested as a Boolean, so the discount leg is written only
+                        ' when vml is nonzero. The same amount then becomes Currma and, times vlz,
+                        ' ma.
+                        If vml Then
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vmm},
+                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * vlr.ToDec(
+                            vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
+                            {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+
+                        End If
+                        ' Stays Nothing unless the condition below holds. The credit block further
+                        ' down tests that same condition before touching it.
+                        Dim DtSilaStocks As List(Of SilaStockAccountShare) = Nothing
+                        Dim DecimalSingle As Decimal = vlr.ToDec(vmo, Nothing)
+                        ' The currency figure is derived from the base amount. For example, vmo
+                        ' 750 at vlz 3.75 gives 200. A zero vlz throws here, and the run ends in
+                        ' the Catch.
+                        Dim DecimalTotal As Decimal = vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing)
+                        ' Store shares are looked up only when vmg is 0, vmp is 1 and vmq is 0.
+                        If vmg = 0 AndAlso vmp = 1 AndAlso vmq = 0 Then
+                            DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, vlh, vli, vlr.ToDec(vmr, Nothing), False, vlr.ToDec(vmo, Nothing), vlr.ToDec(vlz, Nothing))
+                            ' With several shares, the cost debit becomes the sum of the shares so
+                            ' it equals the per-store credits written later. For example, shares
+                            ' of 300 and 450 base give a debit of 750. With one share, the debit
+                            ' keeps the vmo figures.
+                            If (DtSilaStocks.Count > 1) Then
+                                DecimalSingle = 0
+                                DecimalTotal = 0
+                                For Each col In DtSilaStocks
+                                    DecimalSingle = DecimalSingle + col.BaseAmount
+                                    DecimalTotal = DecimalTotal + col.CurrAmount
+                                Next
+                            End If
+                        End If
+                        ' vms is tested as a Boolean, so a zero account writes no cost debit. This
+                        ' test leaves out vmq. With vmq nonzero, the debit is written with the
+                        ' unsplit vmo figures and no cost credit follows.
+                        If vmg = 0 AndAlso vmp = 1 AndAlso vms Then
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vms},
+                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", DecimalTotal}, {"Currda", 0},
+                            {"ma", DecimalSingle}, {"da", 0}, {"DocumentWait",
+                             vlr.ToDec(vma, Nothing)},
+                            {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+                        End If
+                        If vmg = 0 AndAlso vmp = 1 AndAlso vmq = 0 Then
+                            ' One share posts the whole of vmo to that share's account, which
+                            ' matches the unsplit debit. An empty list falls to the loop and
+                            ' writes no cost credit.
+                            If DtSilaStocks.Count = 1 Then
+                                Dim _Column As Long = DtSilaStocks.Item(0).TreeID
+                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", _Column},
+                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing)},
+                                {"ma", 0}, {"da", vlr.ToDec(vmo, Nothing)}, {"DocumentWait",
+                            vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
+                                {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, 0)
+                                If RES <> "" Then
+                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    Exit Sub
+                                End If
+                            Else
+                                ' Each share credits its own account for its own amounts and
+                                ' passes its StoreID. The single-share path above passes 0.
+                                For Each col In DtSilaStocks
+                                    RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                    {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                    {"TreeID", col.TreeID}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0},
+                                    {"Currda", col.CurrAmount}, {"ma", 0}, {"da", col.BaseAmount}, {"DocumentWait",
+                                     vlr.ToDec(vma, Nothing)},
+                                    {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
+                                    {"Del", vlr.ToDec(vmd, Nothing)}
+                                }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, col.StoreID)
+                                    If RES <> "" Then
+                                        FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        Exit Sub
+                                    End If
+                                Next
+                            End If
+
+                        End If
+                        ' vmt is tested as a Boolean. Extra charges are read only when it is
+                        ' nonzero.
+                        If vmt Then
+                            Dim SqlStr = "SELECT * FROM TblFatoraNisba WHERE FatoraID=" & vlr.ToDec(vlh, Nothing) & " AND DocumentType=" & vlr.ToDec(vli, Nothing) & ""
+                            Dim DtbNisba As DataTable = vlr.GetDataTable(SqlStr)
+                            If Not IsNothing(DtbNisba) AndAlso DtbNisba.Rows.Count > 0 Then
+                                ' Rows are posted only when vmu is 0, or when vmu is 1 and vmv is
+                                ' 0. Otherwise the rows read are ignored.
+                                If vmu = 0 OrElse (vmu = 1 And vmv = 0) Then
+                                    For Row = 0 To DtbNisba.Rows.Count - 1 Step 1
+
+                                        Dim NisbaTree As Object = vlr.ToDec(DtbNisba.Rows(Row)("TreeID"), Nothing)
+                                        Dim NisbaAmount As Double = 0.0
+                                        Dim _Val = DtbNisba.Rows(Row)("NisbaQema")
+                                        Dim _Name = ""
+                                        ' A value holding "%" is a rate on vmw. For example, "5%"
+                                        ' on vmw 2000 gives 100. A value without "%" is taken as a
+                                        ' fixed currency amount.
+                                        If _Val.ToString.Contains("%") Then
+                                            NisbaAmount = vlr.ToDec(vmw, Nothing) * (vlr.ToDec(_Val.ToString.Split("%")(0), Nothing) / 100)
+                                            _Name = DtbNisba.Rows(Row)("NisbaNote").ToString.Trim
+                                        Else
+                                            NisbaAmount = vlr.ToDec(_Val, Nothing)
+                                            _Name = DtbNisba.Rows(Row)("NisbaNote").ToString.Trim
+                                        End If
+                                        ' NisbaAmount is a Double tested as a Boolean, so a zero
+                                        ' amount writes neither leg of its pair.
+                                        If NisbaAmount Then
+
+                                            ' The debit and credit of one charge row carry the
+                                            ' same number, Row + 2. The first row is numbered 2.
+                                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                        {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                        {"TreeID", vmt}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", NisbaAmount}, {"Currda", 0},
+                                        {"ma", NisbaAmount * vlr.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
+                                         vlr.ToDec(vma, Nothing)},
+                                        {"Note", _Name}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                        {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                    }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralDebit, Row + 2, 0)
+                                            If RES <> "" Then
+                                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                                Exit Sub
+                                            End If
+                                            ' This credit mirrors the debit above with the same
+                                            ' NisbaAmount, so each charge row nets to zero.
+                                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                        {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                        {"TreeID", NisbaTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
+                                        {"Currma", 0}, {"Currda", NisbaAmount}, {"ma", 0}, {"da", NisbaAmount * vlr.ToDec(vlz, Nothing)},
+                                        {"DocumentWait", vlr.ToDec(vma, Nothing)},
+                                        {"Note", _Name}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                        {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                    }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralCredit, Row + 2, 0)
+                                            If RES <> "" Then
+                                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                                Exit Sub
+                                            End If
+                                        End If
+
+                                    Next
+                                End If
+                            End If
+                        End If
+                    ElseIf vlj = 3 Then
+                        ' Same override rule as in the vlj = 1 branch, here replacing vmx and
+                        ' setting vmy.
+                        If vmg = 1 And vmh <> 0 Then
+                            vmx = vmh
+                            vmy = True
+                        End If
+
+                        ' Mirror of the vlj = 1 layout. Here vmk is debited and the cost, discount
+                        ' and settlement accounts are credited.
+                        RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                        {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vmx},
+                        {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * vlr.ToDec(vlz, Nothing)},
+                        {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                        {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                    }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                        If RES <> "" Then
+                            FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                            Exit Sub
+                        End If
+
+                        ' These stay at the whole vmo figures when there is one share. The cost
+                        ' credit below then equals the single debit.
+                        Dim DecimalSingle As Decimal = vlr.ToDec(vmo, Nothing)
+                        Dim DecimalTotal As Decimal = vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing)
+
+                        ' Unlike the vlj = 1 branch, the share lookup here does not depend on vmq.
+                        If vmg = 0 AndAlso vmp = 1 Then
+                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, vlh, vli, vlr.ToDec(vmr, Nothing), False, vlr.ToDec(vmo, Nothing), vlr.ToDec(vlz, Nothing))
+                            ' A single share debits the whole of vmo. Several shares each debit
+                            ' their own amounts, and an empty list writes no cost debit.
+                            If DtSilaStocks.Count = 1 Then
+                                Dim _Column As Long = DtSilaStocks.Item(0).TreeID
+                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", _Column},
+                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing)}, {"Currda", 0},
+                                {"ma", vlr.ToDec(vmo, Nothing)}, {"da", 0}, {"DocumentWait",
+                             vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
+                                {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, 0)
+                                If RES <> "" Then
+                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    Exit Sub
+                                End If
+                            Else
+                                For Each col In DtSilaStocks
+                                    RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                    {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                    {"TreeID", col.TreeID}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", col.CurrAmount},
+                                    {"Currda", 0}, {"ma", col.BaseAmount}, {"da", 0}, {"DocumentWait",
+                                     vlr.ToDec(vma, Nothing)},
+                                    {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
+                                    {"Del", vlr.ToDec(vmd, Nothing)}
+                                }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostDebit, 0, col.StoreID)
+                                    If RES <> "" Then
+                                        FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        Exit Sub
+                                    End If
+                                Next
+                                ' The totals are rebuilt from the shares after they are posted, so
+                                ' the single credit to vms equals the per-store debits. For
+                                ' example, 300 + 450 base gives a credit of 750.
+                                DecimalSingle = 0
+                                DecimalTotal = 0
+                                For Each col In DtSilaStocks
+                                    DecimalSingle = DecimalSingle + col.BaseAmount
+                                    DecimalTotal = DecimalTotal + col.CurrAmount
+                                Next
+                            End If
+                        End If
+
+                        ' The vms credit is written without testing vms, unlike the vlj = 1
+                        ' branch.
+                        If vmg = 0 AndAlso vmp = 1 Then
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vms},
+                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", DecimalTotal},
+                            {"ma", 0}, {"da", DecimalSingle}, {"DocumentWait",
+                             vlr.ToDec(vma, Nothing)},
+                            {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.CostCredit, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+                        End If
+                        ' The discount leg here is a credit, the reverse of the vlj = 1 branch.
+                        If vml Then
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vmm},
+                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml}, {"ma", 0}, {"da", vml * vlr.ToDec(
+                            vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
+                            {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+
+                        End If
+
+                        ' Same split rule as in the vlj = 1 branch: both vls and vlt must be
+                        ' nonzero. These legs carry GarmetraAmalID but not GarmetraAmalHarakaType.
+                        If vls <> 0 AndAlso vlt <> 0 Then
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                {"TreeID", vlu}, {"Currma", 0}, {"Currda", vly},
+                                {"ma", 0}, {"da", vly * vlr.ToDec(vlz, Nothing)}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
+                                {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)},
+                                {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+
+
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                {"TreeID", vls}, {"Currma", 0}, {"Currda", vlt},
+                                {"ma", 0}, {"da", vlt * vlr.ToDec(vlz, Nothing)}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
+                                {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)},
+                                {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+
+                        Else
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                {"TreeID", vlu}, {"Currma", 0}, {"Currda", vmf},
+                                {"ma", 0}, {"da", vmf * vlr.ToDec(vlz, Nothing)}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
+                                {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)},
+                                {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.SettlementCredit, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+
+                        End If
+                        ' The charge pairs are mirrored against the vlj = 1 branch. NisbaTree is
+                        ' debited and vmt is credited, with the same Row + 2 numbering.
+                        If vmt Then
+                            Dim SqlStr = "SELECT * FROM TblFatoraNisba WHERE FatoraID=" & vlr.ToDec(vlh, Nothing) & " AND DocumentType=" & vlr.ToDec(vli, Nothing) & ""
+                            Dim DtbNisba As DataTable = vlr.GetDataTable(SqlStr)
+                            If Not IsNothing(DtbNisba) AndAlso DtbNisba.Rows.Count > 0 Then
+                                If vmu = 0 OrElse (vmu = 1 And vmv = 0) Then
+                                    For Row = 0 To DtbNisba.Rows.Count - 1 Step 1
+
+                                        Dim NisbaTree As Object = vlr.ToDec(DtbNisba.Rows(Row)("TreeID"), Nothing)
+                                        Dim NisbaAmount As Double = 0.0
+                                        Dim _Val = DtbNisba.Rows(Row)("NisbaQema")
+                                        Dim _Name = ""
+                                        If _Val.ToString.Contains("%") Then
+                                            NisbaAmount = vlr.ToDec(vmw, Nothing) * (vlr.ToDec(_Val.ToString.Split("%")(0), Nothing) / 100)
+                                            _Name = DtbNisba.Rows(Row)("NisbaNote").ToString.Trim
+                                        Else
+                                            NisbaAmount = vlr.ToDec(_Val, Nothing)
+                                            _Name = DtbNisba.Rows(Row)("NisbaNote").ToString.Trim
+                                        End If
+                                        If NisbaAmount Then
+
+                                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                        {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                        {"TreeID", NisbaTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", NisbaAmount}, {"Currda", 0},
+                        {"ma", NisbaAmount * vlr.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
+                         vlr.ToDec(vma, Nothing)},
+                        {"Note", _Name}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                        {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                    }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralDebit, Row + 2, 0)
+                                            If RES <> "" Then
+                                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                                Exit Sub
+                                            End If
+                                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                        {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                        {"TreeID", vmt}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", NisbaAmount},
+                        {"ma", 0}, {"da", NisbaAmount * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
+                         vlr.ToDec(vma, Nothing)},
+                        {"Note", _Name}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                        {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                    }, {vme}), SilaDataAccess.InvoiceJournalLegRole.NeutralCredit, Row + 2, 0)
+                                            If RES <> "" Then
+                                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                                Exit Sub
+                                            End If
+                                        End If
+
+                                    Next
+                                End If
+                            End If
+                        End If
+
+                    ElseIf vlj = 2 Then
+                        ' Only vmp values 0 and 1 write legs in this branch. Any other value posts
+                        ' nothing for this document.
+                        If vmp = 0 Then
+
+                            If vmg = 1 And vmh <> 0 Then
+                                vmz = vmh
+                                vna = True
+                            End If
+
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vmz},
+                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0},
+                            {"ma", vmk * vlr.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb},
+                            {"CurrID", vlr.ToDec(vmc, Nothing)},
+                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+                            ' The discount account here is vnb, while the vmp = 1 path below uses
+                            ' vnc.
+                            If vml Then
+                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vnb},
+                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml},
+                                {"ma", 0}, {"da", vml * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
+                                 vlr.ToDec(vma, Nothing)},
+                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                If RES <> "" Then
+                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    Exit Sub
+                                End If
+
+
+                            End If
+                            ' This credit to vlu carries the GarmetraAmal fields, which the debit above
+                            ' does not.
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                            vlr.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0}, {"da", vmf * vlr.ToDec(vlz, Nothing)},
+                            {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+
+                        ElseIf vmp = 1 Then
+                            ' The debit account is the store's StoreTreeID for store vmr. If vmg
+                            ' is 1 and vmh is nonzero, vmh is used instead. Unlike the vmp = 0
+                            ' path, this override sets no flag, so it does not cause vny to be
+                            ' invoked.
+                            Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vmr, Nothing)
+                            Dim _StoreTree As Object = vlr.ToDec(vlr.GetValue(strStor, "StoreTreeID"), Nothing)
+                            If vmg = 1 And vmh <> 0 Then
+                                _StoreTree = vmh
+                            End If
+
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", _StoreTree},
+                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * vlr.ToDec(
+                            vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+
+                            ' The credit accounts in this path are the same as in the vmp = 0
+                            ' path, except that the discount goes to vnc.
+                            If vml Then
+                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vnc},
+                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml},
+                                {"ma", 0}, {"da", vml * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
+                                 vlr.ToDec(vma, Nothing)},
+                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                If RES <> "" Then
+                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    Exit Sub
+                                End If
+                            End If
+
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                            vlr.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0}, {"da", vmf * vlr.ToDec(vlz, Nothing)},
+                            {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+
+                            End If
+
+                        End If
+                    ElseIf vlj = 4 Then
+                        ' Mirror of the vlj = 2 branch. vlu is debited for vmf, the discount is
+                        ' debited, and the other account is credited for vmk.
+                        If vmp = 0 Then
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                            vlr.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * vlr.ToDec(vlz, Nothing)}, {"da", 0},
+                            {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+
+                            End If
+                            If vml Then
+                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vnb},
+                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * vlr.ToDec(
+                                vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
+                                {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                If RES <> "" Then
+                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    Exit Sub
+                                End If
+
+                            End If
+
+                            ' Same override as the other branches, here replacing vnd and setting
+                            ' vne.
+                            If vmg = 1 And vmh <> 0 Then
+                                vnd = vmh
+                                vne = True
+                            End If
+
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vnd},
+                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
+                            {"da", vmk * vlr.ToDec(vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb},
+                            {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+                        ElseIf vmp = 1 Then
+
+                            ' Same debits as the vmp = 0 path. The credit then goes to the store
+                            ' account of vmr, looked up below.
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                            vlr.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * vlr.ToDec(vlz, Nothing)}, {"da", 0},
+                            {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+
+                            If vml Then
+                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vnc},
+                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0}, {"ma", vml * vlr.ToDec(
+                                vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
+                                {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                If RES <> "" Then
+                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    Exit Sub
+                                End If
+
+                            End If
+
+                            ' As in the vlj = 2 branch, a vmh override in this path sets no flag.
+                            Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vmr, Nothing)
+                            Dim _StoreTree As Object = vlr.ToDec(vlr.GetValue(strStor, "StoreTreeID"), Nothing)
+                            If vmg = 1 And vmh <> 0 Then
+                                _StoreTree = vmh
+                            End If
+
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", _StoreTree},
+                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0}, {"da", vmk * vlr.ToDec(
+                            vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+
+                        End If
+                    ElseIf vlj = 6 Then
+                        ' Only vmp = 1 writes legs. Any other value, including 0, posts nothing
+                        ' for this document.
+                        If vmp <> 0 Then
+                            If vmp = 1 Then
+                                ' Unlike the cost lookups in the vlj = 1 and vlj = 3 branches,
+                                ' this call passes True and uses vmk times vlz as the base amount.
+                                ' The shares are then debited in place of one account.
+                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, vlh, vli, vlr.ToDec(vmr, Nothing), True, vmk * vlr.ToDec(vlz, Nothing), vlr.ToDec(vlz, Nothing))
+                                If DtSilaStocks.Count = 1 Then
+                                    Dim _Column As Long = DtSilaStocks.Item(0).TreeID
+                                    RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", _Column},
+                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * vlr.ToDec(
+                            vlz, Nothing)}, {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                    If RES <> "" Then
+                                        FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        Exit Sub
+                                    End If
+                                Else
+                                    For Each col In DtSilaStocks
+                                        RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                    {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                    {"TreeID", col.TreeID}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", col.CurrAmount},
+                                    {"Currda", 0}, {"ma", col.BaseAmount}, {"da", 0}, {"DocumentWait",
+                                     vlr.ToDec(vma, Nothing)},
+                                    {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
+                                    {"Del", vlr.ToDec(vmd, Nothing)}
+                                }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                        If RES <> "" Then
+                                            FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                            Exit Sub
+                                        End If
+                                    Next
+                                End If
+
+                                ' The discount is a credit to vnc, then vlu is credited for vmf.
+                                If vml Then
+                                    RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                    {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vnc},
+                                    {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml},
+                                    {"ma", 0}, {"da", vml * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
+                                     vlr.ToDec(vma, Nothing)},
+                                    {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                    {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                                }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                    If RES <> "" Then
+                                        FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        Exit Sub
+                                    End If
+
+                                End If
+
+                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                                vlr.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0}, {"da", vmf * vlr.ToDec(vlz, Nothing)},
+                                {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                If RES <> "" Then
+                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    Exit Sub
+
+                                End If
+                            End If
+                        End If
+                    ElseIf vlj = 10 Then
+                        If vmp <> 0 Then
+                            If vmp = 1 Then
+                                ' Store-to-store move of the base amount vmo, with the currency
+                                ' figure derived as vmo / vlz. The store account of vnf is debited
+                                ' and the store account of vng is credited for the same figures,
+                                ' so the pair nets to zero.
+                                Dim strStor As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vnf, Nothing)
+                                Dim _StoreTree As Object = vlr.ToDec(vlr.GetValue(strStor, "StoreTreeID"), Nothing)
+
+                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                            {"TreeID", _StoreTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
+                            {"Currma", (vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing))}, {"Currda", 0},
+                            {"ma", (vlr.ToDec(vmo, Nothing))}, {"da", 0}, {"DocumentWait",
+                             vlr.ToDec(vma, Nothing)},
+                            {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                If RES <> "" Then
+                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    Exit Sub
+                                End If
+
+
+                                ' The receiving store's account is looked up separately. When vnf
+                                ' and vng name the same store, both legs hit one account.
+                                Dim strStorTo As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vng, Nothing)
+                                Dim _StoreToTree As Object = vlr.ToDec(vlr.GetValue(strStorTo, "StoreTreeID"), Nothing)
+
+                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                            {"TreeID", _StoreToTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
+                            {"Currma", 0}, {"Currda", (vlr.ToDec(vmo, Nothing) / vlr.ToDec(vlz, Nothing))},
+                            {"ma", 0}, {"da", (vlr.ToDec(vmo, Nothing))}, {"DocumentWait",
+                             vlr.ToDec(vma, Nothing)},
+                            {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                If RES <> "" Then
+                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    Exit Sub
+                                End If
+
+                            End If
+                        End If
+                    ElseIf vlj = 14 Then
+                        If vmp <> 0 Then
+                            If vmp = 1 Then
+                                ' Store-to-store move of the currency amount vni. For example, vni
+                                ' 200 at vlz 3.75 gives 750 on each leg. The store account of vnh
+                                ' is debited and the store account of vmr is credited.
+                                Dim strStorFrom As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vnh, Nothing)
+                                Dim _StoreFromTree As Object = vlr.ToDec(vlr.GetValue(strStorFrom, "StoreTreeID"), Nothing)
+                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                            {"TreeID", _StoreFromTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
+                            {"Currma", vlr.ToDec(vni, Nothing)}, {"Currda", 0},
+                            {"ma", vlr.ToDec(vni, Nothing) * vlr.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
+                             vlr.ToDec(vma, Nothing)},
+                            {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                If RES <> "" Then
+                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    Exit Sub
+                                End If
+                                Dim strStorTo As String = "SELECT StoreTreeID FROM TblStore WHERE StoreID=" & vlr.ToDec(vmr, Nothing)
+                                Dim _StoreToTree As Object = vlr.ToDec(vlr.GetValue(strStorTo, "StoreTreeID"), Nothing)
+
+                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                            {"TreeID", _StoreToTree}, {"TreeCostID", vlr.ToDec(vlv, Nothing)},
+                            {"Currma", 0}, {"Currda", vlr.ToDec(vni, Nothing)},
+                            {"ma", 0}, {"da", vlr.ToDec(vni, Nothing) * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
+                             vlr.ToDec(vma, Nothing)},
+                            {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                If RES <> "" Then
+                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    Exit Sub
+                                End If
+                            End If
+                        End If
+                    ElseIf vlj = 15 Then
+                        ' vlu is debited for vmf and the discount account vmm for vml. The stock
+                        ' shares of vmk are credited below.
+                        If vmp = 1 Then
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                        {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                        {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                        vlr.ToDec(vlx, Nothing)}, {"Currma", vmf}, {"Currda", 0}, {"ma", vmf * vlr.ToDec(vlz, Nothing)}, {"da", 0},
+                        {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                        {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                    }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+
+                            End If
+
+                            If vml Then
+                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vmm},
+                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vml}, {"Currda", 0},
+                                {"ma", vml * vlr.ToDec(vlz, Nothing)}, {"da", 0}, {"DocumentWait",
+                                 vlr.ToDec(vma, Nothing)},
+                                {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                                {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                If RES <> "" Then
+                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    Exit Sub
+                                End If
+                            End If
+
+                            ' The credit side comes from the same share lookup as in the vlj = 6
+                            ' branch. A single share takes all of vmk, and an empty list writes no
+                            ' credit.
+                            If vmp = 1 Then
+                                Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, vlh, vli, vlr.ToDec(vmr, Nothing), True, vmk * vlr.ToDec(vlz, Nothing), vlr.ToDec(vlz, Nothing))
+                                If DtSilaStocks.Count = 1 Then
+                                    Dim _Column As Long = DtSilaStocks.Item(0).TreeID
+                                    RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", _Column},
+                                {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vmk}, {"ma", 0},
+                                {"da", vmk * vlr.ToDec(vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb},
+                                {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                            }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+
+                                    If RES <> "" Then
+                                        FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        Exit Sub
+
+                                    End If
+                                Else
+                                    For Each col In DtSilaStocks
+                                        RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                    {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                    {"TreeID", col.TreeID}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0},
+                                    {"Currda", col.CurrAmount}, {"ma", 0}, {"da", col.BaseAmount}, {"DocumentWait",
+                                     vlr.ToDec(vma, Nothing)},
+                                    {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
+                                    {"Del", vlr.ToDec(vmd, Nothing)}
+                                }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                        If RES <> "" Then
+                                            FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                            Exit Sub
+
+                                        End If
+                                    Next
+                                End If
+                            End If
+                        End If
+
+                    ElseIf vlj = 16 Then
+                        ' The store shares of vmk are debited. The discount credit goes to vnc and
+                        ' the vlu credit is vmf, as in the vlj = 6 branch but without the vmp <> 0
+                        ' wrapper.
+                        If vmp = 1 Then
+                            Dim DtSilaStocks = SilaInvoiceDocumentPostingService.StockAccountSharesByWeight(vlr.SQLconn.ConnectionString, vlh, vli, vlr.ToDec(vmr, Nothing), True, vmk * vlr.ToDec(vlz, Nothing), vlr.ToDec(vlz, Nothing))
+                            If DtSilaStocks.Count = 1 Then
+
+                                Dim _Column As Long = DtSilaStocks.Item(0).TreeID
+                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", _Column},
+                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", vmk}, {"Currda", 0}, {"ma", vmk * vlr.ToDec(vlz, Nothing)},
+                            {"da", 0}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                If RES <> "" Then
+                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    Exit Sub
+
+                                End If
+                            Else
+                                For Each col In DtSilaStocks
+                                    RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                                    {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)},
+                                    {"TreeID", col.TreeID}, {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", col.CurrAmount},
+                                    {"Currda", 0}, {"ma", col.BaseAmount}, {"da", 0}, {"DocumentWait",
+                                     vlr.ToDec(vma, Nothing)},
+                                    {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)}, {"CurrSarf", vlr.ToDec(vlz, Nothing)},
+                                    {"Del", vlr.ToDec(vmd, Nothing)}
+                                }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                    If RES <> "" Then
+                                        FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                        Exit Sub
+
+                                    End If
+                                Next
+                            End If
+
+                            If vml Then
+                                RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vnc},
+                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"Currma", 0}, {"Currda", vml}, {"ma", 0},
+                            {"da", vml * vlr.ToDec(vlz, Nothing)}, {"DocumentWait",
+                             vlr.ToDec(vma, Nothing)},
+                            {"Note", "خصم من" & " [ " & vmn & " ] " & "رقم: " & (vlh)}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                                If RES <> "" Then
+                                    FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                    Exit Sub
+
+                                End If
+
+                            End If
+
+                            RES = vns.AddJournalFieldRow(vlr, SilaDataAccess.WithNumericDimensionFields(New Dictionary(Of String, Object) From {
+                            {"QaidID", vlp}, {"DocumentType", vli}, {"DocumentID", vlr.ToDec(vlh, Nothing)}, {"TreeID", vlu},
+                            {"TreeCostID", vlr.ToDec(vlv, Nothing)}, {"GarmetraAmalID", vlr.ToDec(vlw, Nothing)}, {"GarmetraAmalHarakaType",
+                             vlr.ToDec(vlx, Nothing)}, {"Currma", 0}, {"Currda", vmf}, {"ma", 0},
+                            {"da", vmf * vlr.ToDec(vlz, Nothing)}, {"DocumentWait", vlr.ToDec(vma, Nothing)}, {"Note", vmb}, {"CurrID", vlr.ToDec(vmc, Nothing)},
+                            {"CurrSarf", vlr.ToDec(vlz, Nothing)}, {"Del", vlr.ToDec(vmd, Nothing)}
+                        }, {vme}), SilaDataAccess.InvoiceJournalLegRole.Normal, 0, 0)
+                            If RES <> "" Then
+                                FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(RES), "FrmFatora.SaveTblQaid_FireAndForget", vns, RES, "")
+                                Exit Sub
+                            End If
+                        End If
+
+                    End If
+                End If
+
+                ' In a vlq run, nothing is final until this call returns. vnm is set only after it
+                ' succeeds, so an exception inside it still counts as uncommitted in the Catch and
+                ' the Finally.
+                If vlq Then
+                    ' vnj = 0 is passed as a Boolean in both positions. vnj = 0 also decides below
+                    ' whether balances are recomputed on a non-vlq run.
+                    vlr.CommitInvoiceJournalBatch(vlh, vli, vlp, vma, vnj = 0, vnj = 0, vnk, vlm, vlj, vnl, vlo)
+                    vnm = True
+                    If vlo IsNot Nothing Then
+                        ' The committed QaidID can differ from the one the legs were built with.
+                        ' vlp is replaced before anything else uses it.
+                        vlp = vlo.CommittedQaidID
+                        vns.PublishAtomicSalesPosting(vlo, vlg)
+                    End If
+                    ' This lock also guards JournalRequestByDocument in the Finally, so the
+                    ' snapshot write and the version check there do not interleave. The key is
+                    ' built from document id, type and connection string.
+                    SyncLock vns.PendingSaveQaidLock
+                        vns.JournalCommittedSnapshots(vns.InvoiceJournalTaskKey(vlh, vli, vlg.ConnectionString)) = vlm
+                    End SyncLock
+                End If
+
+                ' Balances are recomputed here only when vnj is 0 and the run is not vlq.
+                If vnj = 0 AndAlso Not vlq Then
+                    Dim X = 0
+                    ' Without vnn, no balances are recomputed. vno is set so the failure text is
+                    ' kept, and the method leaves with the Finally still running.
+                    If IsNothing(vnn) Then
+                        vno = "خـطـأ فـي تـعـديـل رصـيد الـحسـاب"
+                        DevExpress.XtraEditors.XtraMessageBox.Show("خـطـأ فـي تـعـديـل رصـيد الـحسـاب", "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                        Exit Sub
+                    Else
+                        ' Each account is collected once, both from vnn and from the legs now
+                        ' stored under vlp. That way, accounts that lost legs and accounts that
+                        ' gained them are both recomputed.
+                        Dim TreeIDsTbl As New List(Of Long)
+                        For Rowe = 0 To vnn.Rows.Count - 1 Step 1
+                            ' A zero account id in vnn marks the account file as faulty through X.
+                            ' The zero id is still added to the list.
+                            If vnn.Rows(Rowe).Item("TreeID") = 0 Then
+                                X = 1
+                            End If
+                            Dim TreeID As Long = CLng(vlr.ToDec(vnn.Rows(Rowe).Item("TreeID"), Nothing))
+                            If Not TreeIDsTbl.Contains(TreeID) Then
+                                TreeIDsTbl.Add(TreeID)
+                            End If
+                        Next
+
+                        ' A separate connection reads the legs as stored now, after the writes
+                        ' above. The QaidID is passed as a BigInt parameter.
+                        Using cnTrees As New Data.SqlClient.SqlConnection(vlg.ConnectionString)
+                            cnTrees.Open()
+                            Using cmTrees As New Data.SqlClient.SqlCommand("SELECT TreeID FROM TblQaid WHERE QaidID=@qaid", cnTrees)
+                                cmTrees.Parameters.Add("@qaid", Data.SqlDbType.BigInt).Value = CLng(vlr.ToDec(vlp, Nothing))
+                                Using dr = cmTrees.ExecuteReader()
+                                    While dr.Read()
+                                        ' A NULL TreeID is read as 0, so it sets X and is
+                                        ' recomputed like any other id.
+                                        Dim TreeID As Long = If(dr.IsDBNull(0), 0L, Convert.ToInt64(dr(0)))
+                                        If TreeID = 0 Then
+                                            X = 1
+                                        End If
+                                        If Not TreeIDsTbl.Contains(TreeID) Then
+                                            TreeIDsTbl.Add(TreeID)
+                                        End If
+                                    End While
+                                End Using
+                            End Using
+                        End Using
+
+
+                        ' Each distinct account is recomputed exactly once, however many legs it
+                        ' has.
+                        For Each Fatora In TreeIDsTbl
+                            SetTreeMelsavel_Core(Fatora, vlg.ConnectionString, True)
+                        Next
+
+                        ' The account file warning is shown only when vnp is nonzero and a zero
+                        ' account id was seen.
+                        If vlr.ToDec(vnp, Nothing) <> 0 Then
+                            If IsNothing(vnn) OrElse X = 1 Then
+                                DevExpress.XtraEditors.XtraMessageBox.Show("يوجد خطأ في ملف الحسابات, يجب الإتصال بمسـؤول النظـام", "خـطـأ", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                            End If
+                        End If
+                    End If
+                End If
+
+                ' Runs vnx on the form's thread through vns.Invoke, using vnt when it is set. Any
+                ' exception from Invoke, including a disposed form, is swallowed, so it never
+                ' reaches the Catch and never reports a posted journal as failed.
+                If vlg.TreeID <> 0 Then
+                    Try
+                        vns.Invoke(If(vnt, New z(AddressOf vnx)))
+                    Catch
+                    End Try
+                End If
+            Catch failure As Exception
+                ' Once vnm is True the journal is already committed. Only a reopen hint is shown,
+                ' and the Finally neither suspends nor restores a draft.
+                If vnm Then
+                    FrmSilaErrorDetails.ShowFailure("تم ترحيل الفاتورة. أعد فتحها لتحديث العرض.", failure, "FrmFatora.SaveTblQaid_FireAndForget", vns, "", "")
+
+                Else
+                    ' Before commit, the failure is recorded and turned into the refusal text kept
+                    ' in vno.
+                    SilaFailureDiagnostics.Capture(
+                            failure, "FrmFatora.SaveTblQaid_FireAndForget", "", Nothing)
+                    ' vno is also the text the Finally extends with the suspension outcome. It
+                    ' must be set before the Finally runs.
+                    vno = vns.InvoicePostingRefusalText(failure)
+                    ' A vlq run shows nothing here. Its message is built up in vno by the Finally
+                    ' instead.
+                    If Not vlq Then
+                        FrmSilaErrorDetails.ShowFailureWithSeverity(
+                            vno,
+                            failure,
+                            "FrmFatora.SaveTblQaid_FireAndForget",
+                            vns,
+                            vno,
+                            MessageBoxIcon.Exclamation,
+                            "")
+                    End If
+
+                End If
+            Finally
+                ' This covers the Exit Sub paths, which show a failure but leave vno blank. vno
+                ' must be a string, not Nothing, when this line runs.
+                If vlq AndAlso Not vnm AndAlso vno.Trim() = "" Then
+                    vno = "لم يكتمل تكوين قيد الفاتورة؛ لم تُستبدل أطرافه. أعد تحميل المستند وراجع بياناته."
+                End If
+
+                ' In the atomic path (vlo set), an uncommitted run restores the draft presentation
+                ' instead of suspending anything.
+                If vlo IsNot Nothing AndAlso Not vnm Then
+                    vns.RestoreAtomicSalesDraftPresentation(vlg)
+                End If
+
+                ' In the legacy path, an uncommitted vlq run suspends the posting. The suspension
+                ' is skipped when a newer request has since been registered for the same document.
+                If vlq AndAlso vlo Is Nothing AndAlso Not vnm Then
+                    Try
+                        Dim suspendOutcome As TelvaBex.FatoraLegacySuspensionOutcome = Nothing
+                        ' The key must be built exactly as at the commit step, from document id,
+                        ' type and connection string, or the version lookup misses.
+                        Dim taskKey = vns.InvoiceJournalTaskKey(vlh, vli, vlg.ConnectionString)
+                        ' The version check and the suspension call run under one hold of the
+                        ' lock. If the stored version differs from vlg.RequestVersion, or none is
+                        ' stored, nothing is suspended.
+                        SyncLock vns.PendingSaveQaidLock
+                            Dim taskVersion As Long
+                            If vns.JournalRequestByDocument.TryGetValue(taskKey, taskVersion) AndAlso
+                               taskVersion = vlg.RequestVersion Then
+                                suspendOutcome = SilaInvoiceDocumentPostingService.SuspendFailedLegacyPosting(
+                                    vlg.ConnectionString,
+                                    CLng(vlh),
+                                    CLng(vli),
+                                    CInt(vlj),
+                                    CLng(vlp),
+                                    vlm,
+                                    CBool(vnk),
+                                    CLng(vnq),
+                                    vnr)
+                            End If
+                        End SyncLock
+                        ' The outcome decides the extra line appended to vno. Either the approved
+                        ' state and the earlier journal were kept, or the document went back to
+                        ' draft.
+                        If suspendOutcome IsNot Nothing Then
+                            vno = $"{vno}{vbCrLf}{If(suspendOutcome.PreservedApprovedState, "بقي اعتماد الفاتورة وقيدها السابق دون تغيير؛ لم يُرحّل الاستبدال الفاشل.", "أُعيدت الفاتورة إلى مسودة؛ راجع السبب ثم أعد اعتمادها.")}"
+                            ' ShowRefusal is run on the form's thread. Unlike the other UI calls
+                            ' here, an exception from it is caught below and added to vno.
+                            vns.Invoke(New z(AddressOf suspendOutcome.ShowRefusal))
+
+                        End If
+                    Catch suspendFailure As Exception
+                        ' A failed suspension is added to vno instead of being thrown, so the
+                        ' cultures are still restored below.
+                        vno = $"{vno}{vbCrLf}تعذر إعادة المستند إلى مسودة؛ أعد تحميله للمراجعة: {suspendFailure.Message}"
+                    End Try
+                End If
+
+                Try
+                    ' The flags are set only where the vmh override replaced an account. Any
+                    ' exception from the UI call is swallowed.
+                    If vmj OrElse vmy OrElse vna OrElse vne Then
+                        vns.Invoke(If(vnu, New z(AddressOf vny)))
+                    End If
+                Catch
+
+                Finally
+                    ' Restored in the innermost Finally, so the previous cultures come back on
+                    ' every path: normal end, Exit Sub, exception, or a failure in the UI call
+                    ' above.
+                    Threading.Thread.CurrentThread.CurrentCulture = previousNumberCulture
+                    Threading.Thread.CurrentThread.CurrentUICulture = previousUiCulture
+                End Try
+            End Try
+
+        End Sub
+
+    End Class
+End Class

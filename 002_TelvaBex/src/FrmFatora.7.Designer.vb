@@ -1,0 +1,53 @@
+Partial Class FrmFatora
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents UserName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl12 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GroupDefultCurrQema As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents FatoraAlsafy As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents FatoraAlkhasm As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents FatoraTotal As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelSysCurrName As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraAlbaqy As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraAlmadfo As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnFatoraMasrof As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LabelControl25 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl24 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl23 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl21 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl20 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GroupItemCost As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents LabelControl13 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents EstehqaqDay As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl30 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents EstehqaqDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents ReminderDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents ReminderTime As DevExpress.XtraEditors.TimeEdit
+    Friend WithEvents ReminderNote As DevExpress.XtraEditors.MemoExEdit
+    Friend WithEvents LabelBranch As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BranchName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents BranchID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelReminderDate As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelReminderNote As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraItemCount As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnSaveAsFinalFatora As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnCopyFatora As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents colStoreName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents DonDocumentLable As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnConvertedLink As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnUndoConversion As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BarManager1 As DevExpress.XtraBars.BarManager
+    Friend WithEvents barDockControlTop As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents barDockControlBottom As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents barDockControlLeft As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents barDockControlRight As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents BarMakhzonHaraka As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarItemHaraka As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarInvoiceOrderDown As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarInvoiceOrderSave As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents PopupMenu1 As DevExpress.XtraBars.PopupMenu
+    Friend WithEvents BarDeleteInvoiceLine As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents InvoiceGridToolTipController As DevExpress.Utils.ToolTipController
+    Friend WithEvents BarItem As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents colCarIDNo As DevExpress.XtraGrid.Columns.GridColumn
+End Class

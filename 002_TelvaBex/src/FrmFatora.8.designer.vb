@@ -1,0 +1,52 @@
+Partial Class FrmFatora
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents BtnConvertToFatoraPay As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents FatoraNote As DevExpress.XtraEditors.MemoExEdit
+    Friend WithEvents LabelProject As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ProjectName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ProjectID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ProjectItemID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BarAddToFatoraTempShra As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarShowItemFolder As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarShowItemPrice As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents FatoraBusy As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BarShowItemUnity As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BtnClearGridRows As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents XtraTabPageSerialNumber As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents GroupControl6 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents SerialNumber As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl39 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GridControl6 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView6 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colSerialID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colSerialNumber As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents BtnSaveSerialNumber As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnDeleteSerialNumber As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SerialID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ItemIDNumber As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents colItemHasSerialNumber As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colGridIndex_2 As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents SerialItemID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents SerialKmiaPay As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents SerialKmiaShra As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ItemType As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents DocumentDateSadad As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents FatoraTotalCost As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ToStoreAmen As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl41 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FromStoreAmen As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl40 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl42 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents StoreFatoraNote As DevExpress.XtraEditors.MemoEdit
+    Friend WithEvents XtraTabPageShipping As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents LabelControl47 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl50 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl51 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl52 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl53 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnSaveShippingData As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnPrintShippingData As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents ShippingKmia As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ShippingItemDetails As DevExpress.XtraEditors.TextEdit
+End Class

@@ -1,0 +1,50 @@
+Partial Class FrmFatora
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents ShippingCustomerMobile As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ShippingCustomerName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl54 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ShippingRajaa As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl55 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ShippingAdress As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ShippingNote As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnSetSarPay As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents colItemSarPay As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemSarPayJ As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemSarPayJJ As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents GroupBarcode As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupPrices As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupCysarex As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupControl10 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents Aladad As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents GroupControl9 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents Alertefa As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents GroupControl8 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents Alard As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents GroupControl7 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents Altol As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl35 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GroupMaxUnity As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents LblMaxUnity As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents MaxUnitKmia As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents colMaxUnitKmia As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents BtnSetFatoraNote As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSetFatoraItemCost As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents CustomerMaxMelsavel As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnGarmetraAmal As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents ChHideTreeMelsavel As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents BarShowMelsavel As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents FatoraGridNote As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ReportFatoraType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents BtnKhazena As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents CurrFatoraAlmadfoCard As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraAlmadfoCard As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeID_Card As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ChShowSadadForm As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents BarBarcodeCreator As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BtnFatoraNisba As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents colKmiaNisba As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemKmiaNisba As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents BarEnterTarkeba As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents LabelControl26 As DevExpress.XtraEditors.LabelControl
+End Class

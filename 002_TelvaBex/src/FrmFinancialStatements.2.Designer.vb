@@ -1,0 +1,56 @@
+Partial Class FrmFinancialStatements
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents ViewCash As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents CashLine As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents CashNote As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents CashCurrent As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents CashComparative As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents PageNotes As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents GridNotes As DevExpress.XtraGrid.GridControl
+    Friend WithEvents ViewNotes As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents NoteCode As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents NoteTitle As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents NoteText As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents NoteCompleted As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents NoteNotApplicable As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents NoteReason As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents NoteCurrent As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents NoteComparative As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents PageDiagnostics As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents GridDiagnostics As DevExpress.XtraGrid.GridControl
+    Friend WithEvents ViewDiagnostics As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents DiagSeverity As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents DiagStatement As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents DiagMessage As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents DiagTreeID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents DiagTreeName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents DiagAmount As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents DiagAction As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents NoteStatus As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents HideZeroLines As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents BtnExport As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents PanelActions As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents BtnPrintOfficial As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnPrintDraft As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnApprove As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnPrepare As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnShow As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnRevision As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnImport As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnCashFlowSetup As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSetup As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnFiscalYearClose As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnInfo As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BranchLookup As DevExpress.XtraEditors.LookUpEdit
+    Friend WithEvents ScopeLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ReportFilterLayout As DevExpress.XtraLayout.LayoutControl
+    Friend WithEvents ReportFilterRoot As DevExpress.XtraLayout.LayoutControlGroup
+    Friend WithEvents ReportQuickFilters As DevExpress.XtraLayout.LayoutControlGroup
+    Friend WithEvents ReportLayoutFilterButton As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents ReportAdvancedSummary As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ReportLayoutSummary As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents BtnReportFilters As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents ReportResultsHost As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents ReportFilterDrawer As DevExpress.XtraEditors.PanelControl
+End Class

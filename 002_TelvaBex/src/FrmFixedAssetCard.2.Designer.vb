@@ -1,0 +1,54 @@
+Partial Class FrmFixedAssetCard
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents SidePanelTop As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents GroupControl1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents FixedAssetID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents lblAssetCode As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents AssetCode As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents lblAssetName As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents AssetName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents lblFixedAssetTypeID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FixedAssetTypeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents FixedAssetTypeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblParentAssetID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ParentAssetID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ParentAssetName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblAssetStatus As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents AssetStatus As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblAcquisitionDate As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents AcquisitionDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents InServiceSwitch As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents lblInServiceDate As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents InServiceDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents lblUsefulLifeMonths As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lblSalvageValue As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SalvageValue As DevExpress.XtraEditors.SpinEdit
+    Friend WithEvents lblOriginalCost As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents OriginalCost As DevExpress.XtraEditors.SpinEdit
+    Friend WithEvents lblTreeCostID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeCostID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeCostName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblStoreID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents StoreID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents StoreName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblAssetTreeID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents AssetTreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents AssetTreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblAccumDepTreeID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents AccumDepTreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents AccumDepTreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblDepExpenseTreeID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DepExpenseTreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents DepExpenseTreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblGainTreeID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GainTreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents GainTreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblLossTreeID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LossTreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LossTreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblInventoryTreeID As DevExpress.XtraEditors.LabelControl
+End Class

@@ -1,0 +1,53 @@
+Partial Class FrmFixedAssetInventoryTransfer
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents SidePanelTop As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents GroupControl1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupControl2 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents lblAssetName As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents AssetName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents lblFixedAssetTypeID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FixedAssetTypeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents FixedAssetTypeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblItemID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ItemName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblStoreID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents StoreID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents StoreName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblQuantity As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents Quantity As DevExpress.XtraEditors.SpinEdit
+    Friend WithEvents lblUnitCost As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents UnitCost As DevExpress.XtraEditors.SpinEdit
+    Friend WithEvents lblConvertDate As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ConvertDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents StartActive As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents lblUsefulLifeMonths As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lblSalvageValue As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SalvageValue As DevExpress.XtraEditors.SpinEdit
+    Friend WithEvents lblAssetTreeID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents AssetTreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents AssetTreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblAccumDepTreeID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents AccumDepTreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents AccumDepTreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblDepExpenseTreeID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DepExpenseTreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents DepExpenseTreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblGainTreeID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GainTreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents GainTreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblLossTreeID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LossTreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LossTreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblInventoryTreeID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents InventoryTreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents InventoryTreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblAssetToInventoryID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents AssetToInventoryID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents AssetToInventoryName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents lblAssetToInventoryItemID As DevExpress.XtraEditors.LabelControl
+End Class

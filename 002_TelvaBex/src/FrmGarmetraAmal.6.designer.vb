@@ -1,0 +1,3 @@
+Partial Class FrmGarmetraAmal
+    Inherits DevExpress.XtraEditors.XtraForm
+End Class

@@ -1,0 +1,56 @@
+Partial Class FrmHarakatAmalyat
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents SideFill As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents SideRight As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents SideLeft As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents SideTop As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colSaveDate As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_amalya_no As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G__doc_name As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colSaveUserName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents Group_1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents LabelControl2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl1 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ToDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents FromDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents CmbShift As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LblShift As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SidePanel1 As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents BtnSearchTreeCost As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents TreeCostID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeCostName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl10 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents colItemName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colEiadaName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents from_amalya As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents to_amalya As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl5 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl6 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents EiadaTypeNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl45 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents EiadaTypeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents EiadaNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents DocNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents EiadaName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents DocName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl16 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl17 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ItemName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl4 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents G_IDNumber As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_doc_alqema As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_com_name As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colSickName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents BtnSearchSick As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SickNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents SickName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl8 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents BtnPrint As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnNew As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_Search As DevExpress.XtraEditors.SimpleButton
+End Class

@@ -1,0 +1,4 @@
+Partial Class FrmInvoiceExpenseEditor
+    Inherits DevExpress.XtraEditors.XtraForm
+
+End Class

@@ -1,0 +1,53 @@
+Partial Class FrmItem
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents colItemType As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemAlwasf As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemMelsavel As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemCost As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemSar As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemSarJ As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents BtnImageEdit As DevExpress.XtraEditors.Repository.RepositoryItemImageEdit
+    Friend WithEvents LabelControl2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DefultUnitID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl5 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl6 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemCost As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl3 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelItemCost As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl4 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemAlwasf As DevExpress.XtraEditors.MemoEdit
+    Friend WithEvents TxtItemBarcode As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents XtraTabControl1 As DevExpress.XtraTab.XtraTabControl
+    Friend WithEvents XtraTabPageUnity As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents XtraTabPageBarcode As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents UnitDefult As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnShorCut As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnRefreshItemCost As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnRefreshItemMelsavel As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents ItemFilterClassificationName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl7 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents XtraTabPageSetting As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents ChangeNisba As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl100 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemHasSlahia As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents GroupUnity As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents UnitID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents UnitSar As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl35 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents UnitKmia As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl19 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnDeleteUnity As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSaveUnity As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents GridControl2 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView2 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colUnitID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colUnitName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colUnitKmia As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colUnitSar As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colUnitMelsavel As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents LabelControl18 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GroupBarcode As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents BtnDeleteBarcode As DevExpress.XtraEditors.SimpleButton
+End Class

@@ -1,0 +1,53 @@
+Partial Class FrmItem
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents BtnSaveBarcode As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BarcodeUnitID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BarcodeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents GridControl3 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView3 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colBarcodeID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colBarcodeUnitID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemBarcode As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colBarcodeUnitName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colPrintBarcode As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents LabelControl32 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl36 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemBarcode As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnSlabEditor As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnMarbleCatalog As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BarcodeUnitName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents GroupItem As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents BtnRefreshSlahiaMelsavel As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents XtraTabPageSlahiaDate As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents GridControl4 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView4 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colIDNumber As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colSlahiaDate As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colSlahiaMelsavel As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents XtraTabPageStore As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents GroupStore As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents StoreID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents StoreName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl9 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnDeleteStore As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSaveStore As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents GridControl5 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView5 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colStoreID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colStoreName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colStoreMelsavel As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents BtnStoreNew As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents colSlahiaStoreName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents XtraTabPageMoreInfo_Gartefen As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents ItemAlmaqas As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl17 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemGlassColor As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl16 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemGlassType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl14 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemCarModel As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl13 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemCarName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl12 As DevExpress.XtraEditors.LabelControl
+End Class

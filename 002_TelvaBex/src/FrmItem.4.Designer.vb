@@ -1,0 +1,51 @@
+Partial Class FrmItem
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents CarCountry As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl27 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents CarColor As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl28 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl29 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents CarStore As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents GroupControl6 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents CarStoreName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents CarSaleName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents CarSale As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents CarHajezName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents CarHajez As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents CarYearMade As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents CarMeter As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents CarStoreDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents CarSaleDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents CarHajezDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents BtnCompanyMessage As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents colCarIDNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarColor As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarCountry As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarMeter As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarYearMade As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarMoreInfo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarStoreInfo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarHajezInfo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarSaleInfo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarStore As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarHajez As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarSale As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents BtnItemMasrof As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LabelControl30 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents CarMasrofNote As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents DefultUnitName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents UnitName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents CompanyMessage As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl31 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents CarEngine As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents colCarEngine As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents ItemHasSerialNumber As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents XtraTabPageSerialNumber As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents GridControl6 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView6 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colSerialID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colGridIndex_2 As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colSerialNumber As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colSerialNumberMelsavel As DevExpress.XtraGrid.Columns.GridColumn
+End Class

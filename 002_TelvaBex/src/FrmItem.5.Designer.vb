@@ -1,0 +1,49 @@
+Partial Class FrmItem
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents BtnPrintSerialNumber As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents StoreTreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents StoreTreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl34 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents colStoreTreeName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDefultUnitName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colPrintSerilaNumber As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents BtnImageEdit_2 As DevExpress.XtraEditors.Repository.RepositoryItemImageEdit
+    Friend WithEvents BtnSetItemSar As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LabelItemMelsavelLow As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemMelsavelLow As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents colItemMelsavelLow As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents XtraTabPageMoreInfo As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents ItemStoreName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl37 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl38 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemSecondName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ItemModel As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl42 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemPartNumber As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl43 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemNote As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl40 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl39 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemMadeYear As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents colItemPartNumber As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemModel As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemSecondName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemMadeYear As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemNote As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents XtraTabControlItem As DevExpress.XtraTab.XtraTabControl
+    Friend WithEvents XtraTabPageMain As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents XtraTabPageSolteNixMontajInfo As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents XtraTabPageItemMaster As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents UcItemMasterManagement1 As UcItemMasterManagement
+    Friend WithEvents ItemTreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ItemTreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl41 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GroupControl9 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupControl8 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupControl7 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents LabelControl44 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemKham3 As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ItemKham2 As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ItemID_2 As DevExpress.XtraEditors.TextEdit
+End Class

@@ -1,0 +1,50 @@
+Partial Class FrmItem
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents ItemName_2 As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl45 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemTadlee As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl46 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemSenf As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl47 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GroupCysarex As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupControl11 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ItemAlertefa As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents GroupControl12 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ItemAlard As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents GroupControl13 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ItemAltol As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl48 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GroupControl10 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupControl15 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ItemSharehaAlard As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents GroupControl16 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ItemSharehaAltol As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl49 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemForma As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl54 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl55 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemAdadInForma As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl56 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemMasaha As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl57 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GroupControlMontagPrint As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupControl32 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupControl33 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupControl34 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupControl35 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents LabelControl66 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GroupControl37 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupControl38 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GroupControl36 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents LabelControl67 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemClolorCount As DevExpress.XtraEditors.SpinEdit
+    Friend WithEvents ItemKlasheh As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl68 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemTransfer As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl70 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemTaglef As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl69 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GroupControl14 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ItemKham2Wazn As DevExpress.XtraEditors.ComboBoxEdit
+End Class

@@ -1,0 +1,51 @@
+Partial Class FrmItem
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents GridView7 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colIDNumberGift As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemNameGift As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemKmiaGift As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents GroupControl17 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ItemKmiaToGift As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnGiftNew As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnDeleteGift As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LabelControl15 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl20 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemKmiaGift As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnSearchItemGift As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LabelControl10 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemIDGift As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ItemNameGift As DevExpress.XtraEditors.ButtonEdit
+    Friend WithEvents IDNumberGift As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnSaveGift As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents colItemIDGift As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents XtraTabPageItemNisba As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents GridControlItemNisba As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridViewItemNisba As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colIDNumberItemNisba As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemIDItemNisba As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemNisbaQema As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTreeIDItemNisba As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTreeNameItemNisba As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents RepositoryItemButtonEditItemNisbaTree As DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit
+    Friend WithEvents colItemNisbaKind As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents RepositoryItemImageComboBoxItemNisbaKind As DevExpress.XtraEditors.Repository.RepositoryItemImageComboBox
+    Friend WithEvents colItemNisbaCutUnit As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemNisbaCutEdges As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents RepositoryItemImageComboBoxItemNisbaCutUnit As DevExpress.XtraEditors.Repository.RepositoryItemImageComboBox
+    Friend WithEvents RepositoryItemImageComboBoxItemNisbaCutEdges As DevExpress.XtraEditors.Repository.RepositoryItemImageComboBox
+    Friend WithEvents BtnSarPayLessCost As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents ChReportWithBigUnity As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents HideItem As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents BtnCopyFatora As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LabelControl33 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemGearBox As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents BtnArsheef As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LabelControl51 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SmartDeviceName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents GroupSmartDevice As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents BtnSmartDeviceON As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSmartDeviceOFF As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SmartDeviceID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents XtraTabPageDamg As DevExpress.XtraTab.XtraTabPage
+End Class

@@ -1,0 +1,52 @@
+Partial Class FrmItemJardMemo
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents LblTitel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ClassificationEditor As VelratoDocumentClassificationEditor
+    Friend WithEvents DescriptionLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents Body As Panel
+    Friend WithEvents MemoGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents MemoEditors As TableLayoutPanel
+    Friend WithEvents LblSheet As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SheetName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LblStore As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents StoreName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LblTreeCost As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeCostName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LblSession As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SessionCell As TableLayoutPanel
+    Friend WithEvents SessionID As DevExpress.XtraEditors.ButtonEdit
+    Friend WithEvents BtnSearchSession As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LblSessionStatus As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SessionStatusName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LblSessionDate As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SessionDate As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents CountGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents CountEditors As TableLayoutPanel
+    Friend WithEvents LblBarcode As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BarcodeCell As TableLayoutPanel
+    Friend WithEvents Txt_Barcode As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnSearchItem As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LblUnit As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents UnitName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LblSlahia As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SlahiaDate As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LblQty As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents QtyCell As TableLayoutPanel
+    Friend WithEvents PhysicalKmia As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnSaveLine As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LblScanMode As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ScanMode As DevExpress.XtraEditors.RadioGroup
+    Friend WithEvents LblItemName As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LblItemCategory As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemCategory As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LblItemAlwasf As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemAlwasf As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LblItemCost As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemCost As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LblItemMelsavel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemMelsavel As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents FilterBar As TableLayoutPanel
+    Friend WithEvents FilterCaption As DevExpress.XtraEditors.LabelControl
+End Class

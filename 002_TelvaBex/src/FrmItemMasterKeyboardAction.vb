@@ -1,0 +1,8 @@
+''' <summary>
+''' None is zero, the value held by an unassigned keyboard action.
+''' </summary>
+Public Enum FrmItemMasterKeyboardAction
+    None
+    SuppressItemCommand
+    ReturnToItem
+End Enum

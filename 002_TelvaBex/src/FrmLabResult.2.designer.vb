@@ -1,0 +1,56 @@
+Partial Class FrmLabResult
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents RepositoryItemComboBox1 As DevExpress.XtraEditors.Repository.RepositoryItemComboBox
+    Friend WithEvents RepositoryItemTextEdit1 As DevExpress.XtraEditors.Repository.RepositoryItemTextEdit
+    Friend WithEvents SideTop As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents ServiceResultHeader As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents Group_1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents BtnSearchSick As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SickNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents SickName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl1 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl25 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents VisitFatra As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl20 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SaveDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents G_eiada_name2 As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_doc_name2 As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents LabelControl50 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ComName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ComNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents btn_visit_doc_count As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents EiadaNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents DocNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents EiadaName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents DocName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl16 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl17 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents PanelControl2 As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents GrpopFeild As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents del As Label
+    Friend WithEvents TreeID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents sick_barcode As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnPrint As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnNew As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSave As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnBack_visit As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_sick_fatora As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents Group_2 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents FatoraID As Label
+    Friend WithEvents btn_kashf_hesab As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents doc_tree_num As Label
+    Friend WithEvents ori_doc As Label
+    Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colSickNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colFatoraID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colSickName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_HajezNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_visit_don As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents GetSickTimer As Timer
+    Friend WithEvents btn_refresh_wait_list As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnPrint_wait_list As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents ch_show_lab_don_list As DevExpress.XtraEditors.ToggleSwitch
+End Class

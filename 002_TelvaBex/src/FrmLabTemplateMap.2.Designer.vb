@@ -1,0 +1,50 @@
+Partial Class FrmLabTemplateMap
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents QuickExpected As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnQuickAdd As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnDeleteField As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents DirectoryOrder As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents TextRepository As DevExpress.XtraEditors.Repository.RepositoryItemMemoEdit
+    Friend WithEvents Commands As FlowLayoutPanel
+    Friend WithEvents BtnNew As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnEdit As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSave As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnRestore As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnAdvanced As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents AdvancedMenu As ContextMenuStrip
+    Friend WithEvents MenuMap As ToolStripMenuItem
+    Friend WithEvents MenuCopy As ToolStripMenuItem
+    Friend WithEvents MenuReference As ToolStripMenuItem
+    Friend WithEvents MenuSuggestions As ToolStripMenuItem
+    Friend WithEvents MenuDevices As ToolStripMenuItem
+    Friend WithEvents MenuReportGroups As ToolStripMenuItem
+    Friend WithEvents MenuTubeTypes As ToolStripMenuItem
+    Friend WithEvents MenuLabelSettings As ToolStripMenuItem
+    Friend WithEvents MenuExternalSettings As ToolStripMenuItem
+    Friend WithEvents TubeTypeSelector As DevExpress.XtraEditors.LookUpEdit
+    Friend WithEvents MenuUnmap As ToolStripMenuItem
+    Friend WithEvents BtnMap As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnApproveReference As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSuggestions As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnDesign As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents DesignMenu As ContextMenuStrip
+    Friend WithEvents MenuDesignSingle As ToolStripMenuItem
+    Friend WithEvents MenuDesignGrouped As ToolStripMenuItem
+    Friend WithEvents MenuRestoreSingle As ToolStripMenuItem
+    Friend WithEvents MenuRestoreGrouped As ToolStripMenuItem
+    Friend WithEvents MenuRepairSingle As ToolStripMenuItem
+    Friend WithEvents MenuRepairGrouped As ToolStripMenuItem
+    Friend WithEvents BtnMethodSettings As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnUnmap As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnRefresh As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents StatusLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents OrderEditor As DevExpress.XtraEditors.SpinEdit
+    Friend WithEvents ServiceCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TemplateCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents OrderCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents NameCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TitleCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents KindCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TubeCaption As DevExpress.XtraEditors.LabelControl
+End Class

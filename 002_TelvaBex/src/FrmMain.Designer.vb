@@ -1,0 +1,51 @@
+Partial Class FrmMain
+    Inherits DevExpress.XtraBars.Ribbon.RibbonForm
+
+    Friend WithEvents LogoutTimer As System.Windows.Forms.Timer
+    Friend WithEvents ResidentTrayIcon As System.Windows.Forms.NotifyIcon
+    Friend WithEvents ResidentTrayManager As DevExpress.XtraBars.BarManager
+    Friend WithEvents ResidentTrayMenu As DevExpress.XtraBars.PopupMenu
+    Friend WithEvents ResidentRestore As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents ResidentStatus As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents ResidentExit As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BackgroundWorker1 As System.ComponentModel.BackgroundWorker
+    Friend WithEvents CheckUpdateTimer As System.Windows.Forms.Timer
+    Friend WithEvents CheackConnectionTimer As System.Windows.Forms.Timer
+    Friend WithEvents CheckSessionTimer As System.Windows.Forms.Timer
+    Friend WithEvents AutoBackUpTimer As System.Windows.Forms.Timer
+    Friend WithEvents PictureEditLogo As DevExpress.XtraEditors.PictureEdit
+    Friend WithEvents RibbonControl1 As DevExpress.XtraBars.Ribbon.RibbonControl
+    Friend WithEvents RibbonPageCards As DevExpress.XtraBars.Ribbon.RibbonPage
+    Friend WithEvents RibbonStatusBar1 As DevExpress.XtraBars.Ribbon.RibbonStatusBar
+    Friend WithEvents TxtProgVersion As DevExpress.XtraBars.BarStaticItem
+    Friend WithEvents BarStaticItem2 As DevExpress.XtraBars.BarStaticItem
+    Friend WithEvents TxtUserName As DevExpress.XtraBars.BarStaticItem
+    Friend WithEvents TxtBranchName As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarStaticItem4 As DevExpress.XtraBars.BarStaticItem
+    Friend WithEvents BarStaticItem5 As DevExpress.XtraBars.BarStaticItem
+    Friend WithEvents TxtServerName As DevExpress.XtraBars.BarStaticItem
+    Friend WithEvents TxtDataBaseName As DevExpress.XtraBars.BarStaticItem
+    Friend WithEvents RibbonPageGroup_TreeCards As DevExpress.XtraBars.Ribbon.RibbonPageGroup
+    Friend WithEvents BarEmployee As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents RibbonPageSetting As DevExpress.XtraBars.Ribbon.RibbonPage
+    Friend WithEvents RibbonPageGroup_Setting As DevExpress.XtraBars.Ribbon.RibbonPageGroup
+    Friend WithEvents BarSecurity As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarSetting As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarCustomer As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarSupplier As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarMasrof As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarItem As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents RibbonPage2 As DevExpress.XtraBars.Ribbon.RibbonPage
+    Friend WithEvents BarFatoraPay As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents RibbonPageFatora As DevExpress.XtraBars.Ribbon.RibbonPage
+    Friend WithEvents RibbonPage3 As DevExpress.XtraBars.Ribbon.RibbonPage
+    Friend WithEvents BarFatoraReturnPay As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarFatoraShra As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarFatoraReturnShra As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarFatoraFirst As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarFatoraTempPay As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents RibbonPageAlmakhzon As DevExpress.XtraBars.Ribbon.RibbonPage
+    Friend WithEvents RibbonPageGroup_Makhzon As DevExpress.XtraBars.Ribbon.RibbonPageGroup
+    Friend WithEvents RibbonPageGroup_MakhzonJard As DevExpress.XtraBars.Ribbon.RibbonPageGroup
+    Friend WithEvents BarItemHaraka As DevExpress.XtraBars.BarButtonItem
+End Class

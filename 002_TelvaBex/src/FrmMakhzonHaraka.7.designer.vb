@@ -1,0 +1,49 @@
+Partial Class FrmMakhzonHaraka
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents BtnImageEdit As DevExpress.XtraEditors.Repository.RepositoryItemImageEdit
+    Friend WithEvents SidePanelTop As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents GroupControl1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ItemID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TxtItemBarcode As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ItemName As DevExpress.XtraEditors.ButtonEdit
+    Friend WithEvents LabelControl5 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl1 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ToDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents LabelControl2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FromDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents LabelControl7 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents ReportStatisticsHost As DevExpress.XtraEditors.XtraScrollableControl
+    Friend WithEvents LblLastManufactured As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents colSilaMfgStatus As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colDocumentDateTime As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCorrectionNominalDate As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCorrectionEffectiveDate As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDocumentNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDocumentTypeName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTreeName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colUnitName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colKmiaShra As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colKmiaPay As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDocumentType As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colSlahiaDate As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents LabelControl11 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SlahiaDate As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents StoreID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl16 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents StoreName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents colStoreName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents BtnPrint As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnNew As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSearch As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSearchItem As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents TreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl3 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ItemAltasnef As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl8 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemGroup As DevExpress.XtraEditors.ComboBoxEdit
+End Class

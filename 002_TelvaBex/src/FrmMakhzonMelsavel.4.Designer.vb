@@ -1,0 +1,4 @@
+Partial Class FrmMakhzonMelsavel
+    Inherits DevExpress.XtraEditors.XtraForm
+
+End Class

@@ -1,0 +1,52 @@
+Partial Class FrmMakhzonMelsavel
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents StoreID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl16 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents StoreName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents colStoreName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents ItemStoreName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl20 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemAlmaqas As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ItemGlassColor As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl1 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl14 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemGlassType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ItemCarModel As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl13 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl12 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl17 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemCarName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ItemAlraqmAltejary As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl4 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents colItemAlraqmAltejary As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemCarName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemCarModel As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemGlassType As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemGlassColor As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemAlmaqas As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemStoreName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemJardKmia As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents GroupControl3 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents colStoreMelsavelHajez As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents XtraTabControl1 As DevExpress.XtraTab.XtraTabControl
+    Friend WithEvents XtraTabPage_Gartefen As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents XtraTabPage_Car As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents colCarIDNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarColor As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarCountry As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarMeter As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarYearMade As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarMoreInfo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarStoreInfo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarHajezInfo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarSaleInfo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarStore As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarHajez As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarSale As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents CarCountry As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents CarColor As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl28 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl29 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl24 As DevExpress.XtraEditors.LabelControl
+End Class

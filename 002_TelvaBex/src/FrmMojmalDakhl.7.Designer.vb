@@ -1,0 +1,56 @@
+Partial Class FrmMojmalDakhl
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents BtnImageEdit As DevExpress.XtraEditors.Repository.RepositoryItemImageEdit
+    Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents BtnSearch As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SidePanelTop As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents GroupControl1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ItemID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TxtItemBarcode As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ItemName As DevExpress.XtraEditors.ButtonEdit
+    Friend WithEvents LabelControl5 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl1 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ToDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents LabelControl2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FromDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents LabelControl7 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnSearchItem As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnPrint As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnNew As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents ReportStatisticsHost As DevExpress.XtraEditors.XtraScrollableControl
+    Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colDocumentNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemCode As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemCategory As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemGroup As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemAltasnef As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemCategoryID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemGroupID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemClassificationID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colKmia As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colKmiaCost As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colSar As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colAlrebah As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDocumentDate As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents SidePanel1 As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents GroupControl2 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents LabelControl3 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TotalCost As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TotalRebah As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TotalPay As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl13 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl4 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemAltasnef As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl8 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemGroup As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelItemFilterGroup As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemCategory As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl9 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents Group_Gartefen As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ItemStoreName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl20 As DevExpress.XtraEditors.LabelControl
+End Class

@@ -1,0 +1,50 @@
+Partial Class FrmMojmalDakhl
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents ItemAlmaqas As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ItemGlassColor As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl10 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl14 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemGlassType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ItemCarModel As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl11 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl12 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl17 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ItemCarName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ItemAlraqmAltejary As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl15 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents colItemAlraqmAltejary As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemCarName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemCarModel As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemGlassType As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemGlassColor As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemAlmaqas As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemStoreName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents StoreID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl16 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents StoreName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents TreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl18 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl26 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents TreeCostID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeCostName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ProjectName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents BranchName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents BranchID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ProjectID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl27 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ShippingComID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ShippingComName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl19 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeID_Mandob As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeName_Mandob As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl31 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents colDocumentType As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents LabelControl21 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FromDateSada As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents LabelControl22 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ToDateSada As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents colUnitName As DevExpress.XtraGrid.Columns.GridColumn
+End Class

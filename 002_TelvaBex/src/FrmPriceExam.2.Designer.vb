@@ -1,0 +1,51 @@
+Partial Class FrmPriceExam
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents SideFill As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents SideRight As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents SideBottom As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents SideLeft As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents SideTop As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents Group_2 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents btn_allow_edit As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents Group_1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents G_TxtEdit_nam As DevExpress.XtraEditors.Repository.RepositoryItemTextEdit
+    Friend WithEvents G_TxtEdit_cost_nam As DevExpress.XtraEditors.Repository.RepositoryItemTextEdit
+    Friend WithEvents colItemID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_exam_no As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colEiadaName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_itm_sar_pay As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_com_nisba As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_sick_nisba As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_exam_count As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_exam_melsavel As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_exam_ok As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents Ch_show_all_exam As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents btn_copy_price As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LabelControl4 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents alnisba As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents G_doc_nisba As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents GroupControl1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents LabelControl1 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents txt_doc_nisba As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents BtnBack As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnPrint As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnAssignDoctors As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnNew As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnDelete As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSave As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents com_tamen_name As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ComNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ComName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl50 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl21 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lbl_price_exam As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents PriceExamNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents PriceExamName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents EiadaTypeNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl45 As DevExpress.XtraEditors.LabelControl
+End Class

@@ -1,0 +1,59 @@
+Partial Class FrmQaidHaraka
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents BtnImageEdit As DevExpress.XtraEditors.Repository.RepositoryItemImageEdit
+
+    Friend WithEvents SidePanelTop As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents GroupControl1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ToDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents LabelControl2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FromDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents LabelControl7 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colDocumentDate As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDocumentNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDocumentTypeName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTreeName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colQaidID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colKmiaShra As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colKmiaPay As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colDocumentType As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents TreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl5 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents colDocumentWait As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents ColNote As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents TreeCostID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeCostName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelProject As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ProjectName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelBranch As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BranchName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents BranchID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ProjectID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl27 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl4 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents CurrID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents CurrName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents colFormType_Number As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents BtnGroupPrint As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents GroupInVisibleField As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents MobileNo As System.Windows.Forms.Label
+    Friend WithEvents BtnPrint As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnNew As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSearch As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSetAsDon As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents GroupControl2 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents colTreeParentName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents SheetID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl14 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SheetName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ChWaitHarakaOnly As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents colQaidDon As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents BtnSetAsNotDon As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents ShowDeleted As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents GarmetraAmalState As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl37 As DevExpress.XtraEditors.LabelControl
+End Class

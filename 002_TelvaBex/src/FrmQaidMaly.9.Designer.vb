@@ -1,0 +1,54 @@
+Partial Class FrmQaidMaly
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents RepositoryItemQaidProjectItem As DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit
+    Friend WithEvents colLineOptions As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents RepositoryItemQaidLineOptions As DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit
+    Friend WithEvents RepositoryItemQaidCurrency As DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit
+    Friend WithEvents RepositoryItemQaidGarmetraAmal As DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit
+    Friend WithEvents RepositoryItemQaidGarmetraAmalHarakaType As DevExpress.XtraEditors.Repository.RepositoryItemImageComboBox
+    Friend WithEvents GarmetraAmalHarakaType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl56 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnGetTreeMelsavel As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSetAsDon As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnAutoQaid As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents IsQaidFirst As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents LabelControl14 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DocumentNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnEmpQaid As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnCopyQaid As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents GroupErad As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents TreeID_Erad As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeName_Erad As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl15 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents barDockControlRight As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents BarDockControl1 As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents BarManager1 As DevExpress.XtraBars.BarManager
+    Friend WithEvents barDockControlTop As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents barDockControlBottom As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents barDockControlLeft As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents BarDockControl2 As DevExpress.XtraBars.BarDockControl
+    Friend WithEvents BarTreeHaraka As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarEditQaid As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarDeleteQaid As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarOrderSave As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarOrderDown As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents BarOrderUp As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents PopupMenu1 As DevExpress.XtraBars.PopupMenu
+    Friend WithEvents LblTitel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SettlementTable As DevExpress.Utils.Layout.TablePanel
+    Friend WithEvents SettlementButtonsTable As DevExpress.Utils.Layout.TablePanel
+    Friend WithEvents SettlementAccountTable As DevExpress.Utils.Layout.TablePanel
+    Friend WithEvents LabelSettlementAccount As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelSettlementCounter As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelSettlementBook As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelSettlementBookValue As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelSettlementAmount As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelSettlementLeft As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelSettlementDiff As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelSettlementDiffValue As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelSettlementCurrency As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelSettlementCost As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelSettlementRate As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelSettlementNote As DevExpress.XtraEditors.LabelControl
+End Class

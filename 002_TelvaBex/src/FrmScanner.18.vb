@@ -1,0 +1,3 @@
+Partial Public Class FrmScanner
+    Inherits DevExpress.XtraEditors.XtraForm
+End Class

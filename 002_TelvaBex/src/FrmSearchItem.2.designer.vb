@@ -1,0 +1,57 @@
+Partial Class FrmSearchItem
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents GroupControl1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colItemID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemCode As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemCategory As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemCategoryID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemGroupID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemClassificationID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemGroup As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemType As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemAlwasf As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colIStoreMelsavel As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemCost As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemSar As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemSarJ As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents BtnImageEdit As DevExpress.XtraEditors.Repository.RepositoryItemImageEdit
+    Friend WithEvents ItemName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents colItemAlraqmAltejary As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemCarName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemCarModel As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemGlassType As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemGlassColor As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemAlmaqas As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemStoreName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents StoreID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl14 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents StoreName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents colItemAltasnef As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents BtnAddItem As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents colItemImage As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents BtnImageEditItemSearch As DevExpress.XtraEditors.Repository.RepositoryItemImageEdit
+    Friend WithEvents SidePanel1 As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents GridControl2 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView2 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colItemGroup2 As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents GridControl3 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView3 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colItemAltasnef2 As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarIDNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarColor As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarCountry As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarMeter As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarYearMade As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarMoreInfo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarStoreInfo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarHajezInfo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarSaleInfo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarStore As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarHajez As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCarSale As DevExpress.XtraGrid.Columns.GridColumn
+End Class

@@ -1,0 +1,56 @@
+Partial Class FrmSetting
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents NewAfterSave As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents ShowSadadForm As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents ConvertFatoraWithSameDate As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents SetMandobSarNisbaPay As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents SetNisbaTreeByFatora As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents LabelControl18 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TempCardMasrofNisba As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents PrintAfterSave As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents PrintFatoraDirect As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents HideFatoraQR As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents HideTreeMelsavel As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents GroupTalabyaPrinter As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents InventoryCostGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents InventoryItemsGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents OrderWorkflowGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents OrderWorkflowToggle As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents OrderAutoPermitCheck As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents AskCurrencyRate As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents OrderApprovalLimitLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents OrderApprovalLimitEditor As DevExpress.XtraEditors.SpinEdit
+    Friend WithEvents PurchaseVarianceLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents PurchaseVarianceEditor As DevExpress.XtraEditors.SpinEdit
+    Friend WithEvents OrderReceiptBookLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents OrderReceiptBookName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents OrderProductionValuationLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents OrderProductionValuationEditor As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents OrderProductionBookLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents OrderProductionBookName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents OrderProductionBookID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents OrderProductionCreditLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents OrderProductionCreditName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents OrderProductionCreditID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents OrderWorkOrderToggle As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents OrderReceiptBookID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents OrderIssueBookLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents OrderIssueBookName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents OrderIssueBookID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents OrderWorkflowNoteLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents OrderWorkflowSetupButton As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents OrderLegacyLinkButton As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents CostAsSarShra As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents SkipSetItemOrHesabMelsavel As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents SkipCheackItemMelsavel As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents AllowGift As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents AutoFatoraTempShra As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents EnterFatoraGarmetra As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents ManufacturingEffectiveCorrectionToggle As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents DimensionsCompanyGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents DimensionsAccountsGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents UseCostCentersToggle As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents UseBranchesToggle As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents UseProjectsToggle As DevExpress.XtraEditors.ToggleSwitch
+End Class

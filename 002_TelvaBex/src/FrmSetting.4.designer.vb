@@ -1,0 +1,67 @@
+Partial Class FrmSetting
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents EnterProjectToggle As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents ProjectBudgetAlertLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ProjectBudgetAlertEditor As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents UseItemExpiryDatesToggle As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents DimensionsNoteLabel As DevExpress.XtraEditors.LabelControl
+
+    Friend WithEvents EnterTreeCost As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents ShowTreeAsTreeCost As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents DevicesPrintersGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents DevicesBarcodeGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents LabelControl12 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents CasherPrinter As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl1 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents CodePrinter As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl14 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents PaperType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl3 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents CodeLabelSize As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents MezanCode As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl4 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BarcodeReaderImagePath As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnSelectImage As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents CashierAgentGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents CashierAgentToggle As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents CashierAgentStatusLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents OfflineWorkGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents OfflineWorkToggle As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents CloudMailboxToggle As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents CloudMailboxHintLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents OfflineStatusLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents OfflineNoteLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents OfflinePrepareButton As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents XtraTabControl2 As DevExpress.XtraTab.XtraTabControl
+    Friend WithEvents XtraTabPageActivity As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents XtraTabPageBioTime As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents XtraTabPage3 As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents XtraTabPage4 As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents XtraTabPage5 As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents XtraTabPageMaintenance As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents GroupControl1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents LabelControl11 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SystemType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl5 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelJardType As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeJardType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents GroupControl2 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents SystemEdit_Resturant As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents SystemEdit_Car As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents SystemEdit_Service As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents SystemEdit_Gartefen As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents SystemEdit_Welvezo As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents SystemEdit_PelteZa As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents SystemEdit_Marble As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents ActivityChoice As DevExpress.XtraEditors.RadioGroup
+    Friend WithEvents ActivityFlagsHost As Panel
+    Friend WithEvents LabelBioServerType As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BioTimeServerType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelBioVersion As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BioTimeVersion As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl23 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BioTimeUrl As DevExpress.XtraEditors.TextEdit
+End Class

@@ -1,0 +1,55 @@
+Partial Class FrmSheet
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents TreeID_AjezFaiedStore As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents JardHiddenFields As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents XtraTabPage_PayShra1 As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents ItemsAgentGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ItemsAgentLayout As TableLayoutPanel
+    Friend WithEvents LabelFatoraTree As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeName_FatoraTree As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelFatoraTree2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeName_FatoraTree2 As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelFatoraTreeMasrof As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeName_FatoraTreeMasrof As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelMandobMasrof As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeName_MandobMasrof As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl31 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraTreeName_Mandob As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelMandobNisba As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraMandobSarNisba As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeID_FatoraTree As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeID_FatoraTree2 As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeID_FatoraTreeMasrof As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeID_MandobMasrof As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents FatoraTreeID_Mandob As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents PayShra1HiddenFields As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ItemGroupBar As TableLayoutPanel
+    Friend WithEvents AllowFatoraItemGroupSheet As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents BtnAddItemGroup As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnRemoveItemGroup As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents GroupControl17 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents GridControl2 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView2 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colSheetID_2 As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colItemGroup As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents XtraTabPage_PayShra2 As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents InvoiceOptionsGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ToggleGrid As TableLayoutPanel
+    Friend WithEvents StopFatoraQaid As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents StopFatoraHaraka As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents StopFatoraCostSale As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents SkipSetItemOrHesabMelsavel As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents SkipCheackItemMelsavel As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents Sheet_StopUserHistory As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents ChFatoraLiveEnter As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents ChFatoraBarcode As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents ShowSadadForm As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents NewAfterSave As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents PrintAfterSave As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents PrintFatoraDirect As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents PrintFatoraTaslem As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents ShowMaxUnityKmia As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents ShowAlbaad As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents StopAutoSelectUnity As DevExpress.XtraEditors.ToggleSwitch
+End Class

@@ -1,0 +1,52 @@
+Partial Class FrmSheet
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents NumberPadding As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelNextNumber As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents NextNumber As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents NumberYearly As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents LabelNumberPreview As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents NumberPreview As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnSuggestNumbering As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents XtraTabControlDetails As DevExpress.XtraTab.XtraTabControl
+    Friend WithEvents XtraTabPageFatora As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents InvoiceGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents FatoraLayout As TableLayoutPanel
+    Friend WithEvents SignatureCell As TableLayoutPanel
+    Friend WithEvents BtnSpace As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LabelControl13 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DocumentSing As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl12 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraTreeCostID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents FatoraTreeCostName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl27 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl7 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraAddSarNisba As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents FatoraSarType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl5 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl4 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraCurrID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents FatoraStoreID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl1 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraStoreName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents FatoraCurrName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents FatoraBottomNote As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl18 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraNaqdyAjel As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelPaperType As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents PaperType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents FatoraHiddenFields As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents XtraTabPage_Pay As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents SalesAccountsGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents SalesAccountsLayout As TableLayoutPanel
+    Friend WithEvents LabelTotalPay As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeName_TotalPay As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelMardodPay As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeName_MardodPay As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelAlKhasmAlMasmoh As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeName_AlKhasmAlMasmoh As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelCostSale As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeName_CostSale As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents PayHiddenFields As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents TreeID_TotalPay As DevExpress.XtraEditors.TextEdit
+End Class

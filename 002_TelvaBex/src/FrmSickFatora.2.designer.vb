@@ -1,0 +1,55 @@
+Partial Class FrmSickFatora
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents ClassificationEditor As SilaDocumentClassificationEditor
+    Friend WithEvents BtnServiceArchive As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SourceEncounterID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents RepositoryItemComboBox1 As DevExpress.XtraEditors.Repository.RepositoryItemComboBox
+    Friend WithEvents RepositoryItemTextEdit1 As DevExpress.XtraEditors.Repository.RepositoryItemTextEdit
+    Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents G_TxtEdit As DevExpress.XtraEditors.Repository.RepositoryItemTextEdit
+    Friend WithEvents ch_doc_call As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents LabelControl38 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents QaidID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents EnterNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl49 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl48 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl44 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents SideFill2 As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents SideTop As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents Group_1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents BtnSearchSick As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents SickNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents SickName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl1 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl25 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents VisitFatra As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents EiadaTypeNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl45 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents EiadaTypeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents EiadaNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents DocNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents EiadaName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents DocName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelControl16 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl17 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents PanelControl2 As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents GrpopFeild As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents IDNumber As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents HajezNo As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents EditTime As Label
+    Friend WithEvents EditDate As Label
+    Friend WithEvents SaveTime As Label
+    Friend WithEvents EditUser As Label
+    Friend WithEvents SaveUser As Label
+    Friend WithEvents fat_info As Label
+    Friend WithEvents del As Label
+    Friend WithEvents kashf_exam_no As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents sick_barcode As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnBack As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents GroupControl1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents LabelControl4 As DevExpress.XtraEditors.LabelControl
+End Class

@@ -1,0 +1,52 @@
+Partial Class FrmSickFatora
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents ComNo As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents btn_visit_doc_count As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_morajaa As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_kashf As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents total As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents btn_hajez_mabdaie As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LabelControl39 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents alkhasm As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl43 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents alkhasm_type As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents btn_search_item As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_search_khedma As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents visit_no As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents btn_clear As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents visit_type As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents btn_tmp_fat As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents esal_don As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ShiftID As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents HospitalCashAmount As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents HospitalCardAmount As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents HospitalCardTreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TempFatTimer As Timer
+    Friend WithEvents btn_esal_qabd As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_prev As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_next As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents alsafy As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl3 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents Group_2 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ch_private As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents ch_company As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents LabelControl5 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents alkhasm_nisba As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents esal_no As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl6 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ComboBoxEdit1 As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents all_mostatmer_sar As Label
+    Friend WithEvents all_eiada_sar As Label
+    Friend WithEvents all_doc_sar As Label
+    Friend WithEvents LabelControl69 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ch_hide_melsavel As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents melsavel As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnPrint_lab_result As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LabelControl7 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FatoraNote As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents G_khedma_date As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_DateTimeOffsetEdit As DevExpress.XtraEditors.Repository.RepositoryItemDateTimeOffsetEdit
+    Friend WithEvents btn_copy_fat As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents DeletedDocumentLable As DevExpress.XtraEditors.SimpleButton
+End Class

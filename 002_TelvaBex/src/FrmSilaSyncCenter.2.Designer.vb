@@ -1,0 +1,6 @@
+Partial Class FrmSilaSyncCenter
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    '=== Sync Worker group ===
+
+End Class

@@ -1,0 +1,50 @@
+Partial Class FrmSmartImport
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents PanelHeader As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents LblSummary As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnErrorsOnly As DevExpress.XtraEditors.CheckButton
+    Friend WithEvents BtnAcceptVisible As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents HeaderCommands As Windows.Forms.FlowLayoutPanel
+    Friend WithEvents BtnOptionalGroup As DevExpress.XtraEditors.CheckButton
+    Friend WithEvents BtnEmptyColumns As DevExpress.XtraEditors.CheckButton
+    Friend WithEvents ChkBackupBefore As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents ChkSaveValidOnly As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents CmbSheet As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LblSheet As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LblSource As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SplitMain As DevExpress.XtraEditors.SplitContainerControl
+    Friend WithEvents GroupNewValues As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents TreeNewValues As DevExpress.XtraTreeList.TreeList
+    Friend WithEvents RepNewValueMemo As DevExpress.XtraEditors.Repository.RepositoryItemMemoEdit
+    Friend WithEvents colNewValue As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Friend WithEvents colNewKind As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Friend WithEvents colNewRows As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Friend WithEvents LblNewValuesHint As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colRowNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colStatus As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colError As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colAccept As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents RepAccept As DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit
+    Friend WithEvents RepAccepted As DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit
+    Friend WithEvents RepTextEdit As DevExpress.XtraEditors.Repository.RepositoryItemTextEdit
+    Friend WithEvents PanelCommands As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents LblProgress As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BtnClear As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnPrint As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnTemplate As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnExportDocument As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnMapping As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnDeleteRows As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnAddRow As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnOpenFile As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnPaste As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnValidate As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSave As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents ToolTipController1 As DevExpress.Utils.ToolTipController
+    Friend WithEvents XtraOpenFileDialog1 As DevExpress.XtraEditors.XtraOpenFileDialog
+    Friend WithEvents XtraSaveFileDialog1 As DevExpress.XtraEditors.XtraSaveFileDialog
+    Friend WithEvents PopupMenuGrid As DevExpress.XtraBars.PopupMenu
+End Class

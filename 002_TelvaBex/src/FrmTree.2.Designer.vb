@@ -1,0 +1,51 @@
+Partial Class FrmTree
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Protected Friend WithEvents lbl_mobile As DevExpress.XtraEditors.LabelControl
+    Protected Friend WithEvents HideTree As DevExpress.XtraEditors.ToggleSwitch
+    Protected Friend WithEvents colMobileNo As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Protected Friend WithEvents colTreeNote As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Protected Friend WithEvents colTreeMelsavel As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Protected Friend WithEvents LabelControl3 As DevExpress.XtraEditors.LabelControl
+    Protected Friend WithEvents XtraTabControl1 As DevExpress.XtraTab.XtraTabControl
+    Protected Friend WithEvents XtraTabPage2 As DevExpress.XtraTab.XtraTabPage
+    Protected Friend WithEvents XtraTabPage1 As DevExpress.XtraTab.XtraTabPage
+    Protected Friend WithEvents TreeAddress As DevExpress.XtraEditors.TextEdit
+    Protected Friend WithEvents LabelControl2 As DevExpress.XtraEditors.LabelControl
+    Protected Friend WithEvents LabelControl5 As DevExpress.XtraEditors.LabelControl
+    Protected Friend WithEvents BarManager1 As DevExpress.XtraBars.BarManager
+    Protected Friend WithEvents barDockControlTop As DevExpress.XtraBars.BarDockControl
+    Protected Friend WithEvents barDockControlBottom As DevExpress.XtraBars.BarDockControl
+    Protected Friend WithEvents barDockControlLeft As DevExpress.XtraBars.BarDockControl
+    Protected Friend WithEvents barDockControlRight As DevExpress.XtraBars.BarDockControl
+    Protected Friend WithEvents BarAddParentTree As DevExpress.XtraBars.BarButtonItem
+    Protected Friend WithEvents BarAddTree As DevExpress.XtraBars.BarButtonItem
+    Protected Friend WithEvents PopupMenu1 As DevExpress.XtraBars.PopupMenu
+    Protected Friend WithEvents BarTreeEdit As DevExpress.XtraBars.BarButtonItem
+    Protected Friend WithEvents TreeDetails As DevExpress.XtraEditors.MemoEdit
+    Protected Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
+    Protected Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
+    Protected Friend WithEvents colCurrName As DevExpress.XtraGrid.Columns.GridColumn
+    Protected Friend WithEvents colCurrMelsavel As DevExpress.XtraGrid.Columns.GridColumn
+    Protected Friend WithEvents BtnMoveTreeHaraka As DevExpress.XtraEditors.SimpleButton
+    Protected Friend WithEvents BarExpand As DevExpress.XtraBars.BarButtonItem
+    Protected Friend WithEvents BarClose As DevExpress.XtraBars.BarButtonItem
+    Protected Friend WithEvents GroupControl2 As DevExpress.XtraEditors.GroupControl
+    Protected Friend WithEvents MelsavelFirstMa As DevExpress.XtraEditors.TextEdit
+    Protected Friend WithEvents MelsavelFirstDa As DevExpress.XtraEditors.TextEdit
+    Protected Friend WithEvents LabelMa As DevExpress.XtraEditors.LabelControl
+    Protected Friend WithEvents LabelControl6 As DevExpress.XtraEditors.LabelControl
+    Protected Friend WithEvents BarTreeHaraka As DevExpress.XtraBars.BarButtonItem
+    Protected Friend WithEvents colFirstTreeMelsavel As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Protected Friend WithEvents BarChoseColumns As DevExpress.XtraBars.BarButtonItem
+    Protected Friend WithEvents BtnExcel As DevExpress.XtraEditors.SimpleButton
+    Protected Friend WithEvents TreeCurrID As DevExpress.XtraEditors.TextEdit
+    Protected Friend WithEvents TreeCurrName As DevExpress.XtraEditors.ComboBoxEdit
+    Protected Friend WithEvents LabelControl12 As DevExpress.XtraEditors.LabelControl
+    Protected Friend WithEvents TreeLocation As DevExpress.XtraEditors.ComboBoxEdit
+    Protected Friend WithEvents LabelControl11 As DevExpress.XtraEditors.LabelControl
+    Protected Friend WithEvents LabelControl10 As DevExpress.XtraEditors.LabelControl
+    Protected Friend WithEvents TreeCity As DevExpress.XtraEditors.ComboBoxEdit
+    Protected Friend WithEvents TreeNat As DevExpress.XtraEditors.ComboBoxEdit
+    Protected Friend WithEvents LabelControl14 As DevExpress.XtraEditors.LabelControl
+End Class

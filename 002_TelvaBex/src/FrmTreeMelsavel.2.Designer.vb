@@ -1,0 +1,54 @@
+Partial Class FrmTreeMelsavel
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents BtnImageEdit As DevExpress.XtraEditors.Repository.RepositoryItemImageEdit
+    Friend WithEvents SidePanelTop As DevExpress.XtraEditors.SidePanel
+    Friend WithEvents GroupControl1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ToDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents LabelControl2 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents FromDate As DevExpress.XtraEditors.DateEdit
+    Friend WithEvents LabelControl7 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colTreeID As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTreeNum As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTreeName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTreeNote As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colBalanceStatus As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTreeDisplayName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTreeMelsavel As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colOtherBalances As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents TreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl5 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TreeName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents BtnPrint As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnNew As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSearch As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents GroupInVisibleField As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents TreeParentNum As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeParentLevel As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeParentID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeLevel As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeCostID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeCostName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelProject As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ProjectName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents LabelBranch As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BranchName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents BranchID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents ProjectID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LabelControl27 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LabelControl3 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents HesabType As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents ShowZeroMelsavel As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents colMobileNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents ColMelsavelMa As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents ColMelsavelDa As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents LabelControl6 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents DayNumber As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents colHarakaMa As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colHarakaDa As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents LabelControl4 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents CurrID As DevExpress.XtraEditors.TextEdit
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class FrmVelratoStudio
+    Inherits DevExpress.XtraEditors.XtraForm
+
+End Class

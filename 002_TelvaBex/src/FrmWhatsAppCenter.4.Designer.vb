@@ -1,0 +1,56 @@
+Partial Class FrmWhatsAppCenter
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents LblConnectionGuidance As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents QrGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents QrLayout As TableLayoutPanel
+    Friend WithEvents QrPicture As DevExpress.XtraEditors.PictureEdit
+    Friend WithEvents LblQrState As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents QrStatusLayout As FlowLayoutPanel
+    Friend WithEvents QrProgress As DevExpress.XtraEditors.MarqueeProgressBarControl
+    Friend WithEvents BtnRetryQr As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents QrStatusTimer As Timer
+    Friend WithEvents IndividualLayout As TableLayoutPanel
+    Friend WithEvents IndividualFields As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents IndividualFieldsLayout As TableLayoutPanel
+    Friend WithEvents AccountId As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents AccountName As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents TxtAccountNumber As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TxtCountryCode As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TxtMobile As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TxtNormalizedMobile As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents LblAccountNameCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LblAccountNumberCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LblCountryCodeCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LblMobileCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LblNormalizedMobileCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents IndividualWorkLayout As TableLayoutPanel
+    Friend WithEvents IndividualMessageGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents IndividualMessage As DevExpress.XtraEditors.MemoEdit
+    Friend WithEvents IndividualPreviewGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents IndividualPreviewLayout As TableLayoutPanel
+    Friend WithEvents LblIndividualPreviewRecipient As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LblIndividualPreviewAttachment As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents MemoIndividualPreview As DevExpress.XtraEditors.MemoEdit
+    Friend WithEvents LblIndividualPreviewStatus As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents IndividualAttachmentLayout As TableLayoutPanel
+    Friend WithEvents LblAttachmentCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LblIndividualAttachmentKindCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents CmbIndividualAttachmentKind As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents IndividualAttachment As DevExpress.XtraEditors.ButtonEdit
+    Friend WithEvents ChkIndividualVerify As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents BtnIndividualVerify As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents LblIndividualVerificationState As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BulkLayout As TableLayoutPanel
+    Friend WithEvents BulkTop As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents BulkHeaderLayout As TableLayoutPanel
+    Friend WithEvents LblBulkMessageCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents BulkMessage As DevExpress.XtraEditors.MemoEdit
+    Friend WithEvents LblBulkAttachmentCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents LblBulkAttachmentKindCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents CmbBulkAttachmentKind As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents BulkAttachment As DevExpress.XtraEditors.ButtonEdit
+    Friend WithEvents LblBulkAccountCaption As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents TxtBulkAccountName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents BtnBulkAccountLookup As DevExpress.XtraEditors.SimpleButton
+End Class

@@ -1,0 +1,7 @@
+''' <summary>
+''' Has an empty body, so FrmWorkspaceModuleHub supplies all its behaviour unchanged.
+''' </summary>
+Public Class FrmWorkspaceBranches
+    Inherits FrmWorkspaceModuleHub
+
+End Class

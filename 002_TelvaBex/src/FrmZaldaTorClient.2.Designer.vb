@@ -1,0 +1,56 @@
+Partial Class FrmZaldaTorClient
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents ProblemRecordingCommands As FlowLayoutPanel
+    Friend WithEvents BtnProblemRecord As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnProblemStop As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnProblemExport As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnProblemDetails As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents ChAttachBackup As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents LblProblemRecording As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ProblemStateTimer As Timer
+    Friend WithEvents StagedAttachmentsGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents StagedAttachmentsLayout As TableLayoutPanel
+    Friend WithEvents StagedAttachmentCommandsLayout As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents lblStagedAttachments As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents cmbStagedAttachmentKind As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents StagedAttachmentButtons As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents btnStageAttachment As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btnStageVoice As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btnPreviewStagedAttachment As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btnRemoveStagedAttachment As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents NewRequestVoiceStateHost As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents lblNewRequestVoiceRecordingState As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents btnRetryNewRequestVoice As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btnDiscardNewRequestVoice As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents gridStagedAttachments As DevExpress.XtraGrid.GridControl
+    Friend WithEvents viewStagedAttachments As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colStagedFileName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colStagedKind As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colStagedSize As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents tabHistory As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents HistoryWorkspaceLayout As DevExpress.XtraEditors.SplitContainerControl
+    Friend WithEvents TicketListGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents gridTickets As DevExpress.XtraGrid.GridControl
+    Friend WithEvents viewTickets As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colTicketId As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTicketNumber As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTicketSubject As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTicketCompany As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colTicketStatus As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents HistoryDetailTabs As DevExpress.XtraTab.XtraTabControl
+    Friend WithEvents tabConversation As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents tabAttachments As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents ConversationGroup As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents ConversationLayout As TableLayoutPanel
+    Friend WithEvents ConversationHeaderLayout As TableLayoutPanel
+    Friend WithEvents lblSelectedTicket As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lblSelectedSubject As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lblSelectedStatus As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lblSelectedContext As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ConversationContextActionsLayout As TableLayoutPanel
+    Friend WithEvents btnApprove As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btnReject As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btnResolved As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btnDispute As DevExpress.XtraEditors.SimpleButton
+End Class

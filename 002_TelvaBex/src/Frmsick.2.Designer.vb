@@ -1,0 +1,55 @@
+Partial Class FrmSick
+    Inherits DevExpress.XtraEditors.XtraForm
+
+    Friend WithEvents MotherNameLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents MotherName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents NatIDLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents NatID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents SickPlaceLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents SickPlace As DevExpress.XtraEditors.ComboBoxEdit
+    Friend WithEvents KafilNameLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents KafilName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents KafilMobileLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents KafilMobile As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents DealLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents Group_2 As TableLayoutPanel
+    Friend WithEvents ChPrivate As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents ChCompany As DevExpress.XtraEditors.CheckEdit
+    Friend WithEvents ComNameLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents ComName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents EmpIDLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents EmpID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeNameLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents HiddenFields As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents TreeID As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents AgeMonths As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents TreeName As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents StopCardLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents StopCard As DevExpress.XtraEditors.ToggleSwitch
+    Friend WithEvents Del As Label
+    Friend WithEvents RegisterTitle As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
+    Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colSickNo As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colSickName As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_birth_date As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_sick_place As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents G_mobile As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colSaveDate As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents Commands As TableLayoutPanel
+    Friend WithEvents BtnSave As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_edit As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnNew As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnDelete As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_sick_ewa As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_sick_fatora As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_esal_qabd As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_sick_esal As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_company_card As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnMore As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents BtnSearchSick As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents StatusLabel As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents btn_allow_edit As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_search_alkhadamat As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btn_show_tree As DevExpress.XtraEditors.SimpleButton
+End Class

@@ -1,0 +1,11 @@
+Public Interface IArchiveAudioRecorder
+    Inherits IDisposable
+    Sub Start(ByVal device As String)
+    Sub Pause()
+    ''' <summary>
+    ''' Resume is bracketed because it is a Visual Basic keyword.
+    ''' </summary>
+    Sub [Resume]()
+    Sub Finish()
+    Function Poll() As SilaAudioStatus
+End Interface

@@ -1,0 +1,11 @@
+Imports System.Threading
+
+Public Interface ISilaAiProvider
+    ReadOnly Property ProviderName As String
+    ReadOnly Property DefaultModel As String
+    ''' <summary>
+    ''' Takes the system prompt, message history, tool definitions and options, and can be
+    ''' cancelled.
+    ''' </summary>
+    Function ChatAsync(ByVal systemPrompt As String, ByVal messages As IList(Of SilaAiChatMessage), ByVal tools As IList(Of SilaAiToolDefinition), ByVal options As SilaAiChatOptions, ByVal cancellationToken As CancellationToken) As Task(Of SilaAiChatResult)
+End Interface

@@ -1,0 +1,7 @@
+Public Interface ISilaWebSeatTransport
+    ReadOnly Property Route As SilaWebSeatRoute
+    ''' <summary>
+    ''' userNo is Integer?, so Nothing can be passed in place of a user number.
+    ''' </summary>
+    Function Execute(ByVal action As String, ByVal kind As String, ByVal userNo As Integer?) As SilaWebSeatResult
+End Interface

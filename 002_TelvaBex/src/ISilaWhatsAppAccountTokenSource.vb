@@ -1,0 +1,6 @@
+Public Interface ISilaWhatsAppAccountTokenSource
+    ''' <summary>
+    ''' GetAccountToken returns the account token as a String.
+    ''' </summary>
+    Function GetAccountToken() As String
+End Interface

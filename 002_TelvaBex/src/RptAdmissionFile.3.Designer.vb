@@ -1,0 +1,4 @@
+Partial Class RptAdmissionFile
+    Inherits DevExpress.XtraReports.UI.XtraReport
+
+End Class

@@ -1,0 +1,4 @@
+Partial Class RptBarcodeLabelHozmaDetails
+    Inherits DevExpress.XtraReports.UI.XtraReport
+
+End Class

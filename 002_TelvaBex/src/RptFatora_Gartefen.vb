@@ -1,0 +1,5 @@
+''' <summary>
+''' Layout lives in InitializeComponent; its parameters are hidden, so callers must set them.
+''' </summary>
+Public Class RptFatora_Gartefen
+End Class

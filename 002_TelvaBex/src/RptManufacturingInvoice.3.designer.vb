@@ -1,0 +1,4 @@
+Partial Class RptManufacturingInvoice
+    Inherits DevExpress.XtraReports.UI.XtraReport
+
+End Class

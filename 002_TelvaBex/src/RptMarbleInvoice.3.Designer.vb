@@ -1,0 +1,4 @@
+Partial Class RptMarbleInvoice
+    Inherits DevExpress.XtraReports.UI.XtraReport
+
+End Class

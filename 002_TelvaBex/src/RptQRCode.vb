@@ -1,0 +1,6 @@
+''' <summary>
+''' Set the hidden FatoraID parameter before printing; it becomes the QR text.
+''' </summary>
+Public Class RptQRCode
+
+End Class

@@ -1,0 +1,4 @@
+Partial Class RptShiftAllDetailsA4
+    Inherits DevExpress.XtraReports.UI.XtraReport
+
+End Class

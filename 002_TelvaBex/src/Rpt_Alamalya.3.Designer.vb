@@ -1,0 +1,4 @@
+Partial Class Rpt_Alamalya
+    Inherits DevExpress.XtraReports.UI.XtraReport
+
+End Class

@@ -1,0 +1,8 @@
+Public NotInheritable Class SilaOfflineSnapshotLoadResult
+    Public Status As SilaOfflineSnapshotLoadStatus
+    ''' <summary>
+    ''' Stays Nothing unless set; read it according to Status.
+    ''' </summary>
+    Public Snapshot As SilaOfflineSnapshot
+    Public Detail As String = String.Empty
+End Class

@@ -1,0 +1,11 @@
+Public NotInheritable Class SilaReportColumn
+    Public Property Key As String
+    Public Property Caption As String
+    ''' <summary>
+    ''' Columns are shown unless this is turned off.
+    ''' </summary>
+    Public Property Visible As Boolean = True
+    Public Property Format As String
+    Public Property Expression As SilaReportExpression
+    Public Property Bucket As String
+End Class

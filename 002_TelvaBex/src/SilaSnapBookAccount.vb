@@ -1,0 +1,10 @@
+''' <summary>
+''' String fields start empty rather than Nothing.
+''' </summary>
+Public NotInheritable Class SilaSnapBookAccount
+    Public SheetId As Long
+    Public AccountId As Long
+    Public Number As String = String.Empty
+    Public Name As String = String.Empty
+    Public CurrencyId As Integer
+End Class

@@ -1,0 +1,16 @@
+''' <summary>
+''' سيلا ويب متاح فقط في نظام سيلا.
+''' </summary>
+Public NotInheritable Class SilaWebAvailability
+    Private Sub New()
+    End Sub
+    Public Shared ReadOnly Property IsAvailable As Boolean
+        Get
+            ' A null SystemTypeName becomes "", so the feature is unavailable.
+            Return String.Equals(Convert.ToString(SystemTypeName), "Sila", StringComparison.OrdinalIgnoreCase)
+        End Get
+    End Property
+    Public Shared Sub RequireAvailable()
+        If Not IsAvailable Then Throw New UnauthorizedAccessException("سيلا ويب متاح في نظام سيلا فقط")
+    End Sub
+End Class

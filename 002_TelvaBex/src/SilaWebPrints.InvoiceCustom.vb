@@ -1,0 +1,5 @@
+Imports DevExpress.XtraReports.UI
+
+Partial Public NotInheritable Class SilaWebPrints
+
+End Class

@@ -1,0 +1,56 @@
+Partial Class UcSilaWorkspaceHome
+    Inherits DevExpress.XtraEditors.XtraUserControl
+
+    Friend WithEvents pnlHomeHeader As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents lblQuickCommands As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents svgLauncherIcons As DevExpress.Utils.SvgImageCollection
+    Friend WithEvents utilityToolTips As DevExpress.Utils.ToolTipController
+    Friend WithEvents appearanceManager As DevExpress.XtraBars.BarManager
+    Friend WithEvents appearanceMenu As DevExpress.XtraBars.PopupMenu
+    Friend WithEvents appearanceSkin As DevExpress.XtraBars.SkinDropDownButtonItem
+    Friend WithEvents appearancePalette As DevExpress.XtraBars.SkinPaletteDropDownButtonItem
+    Friend WithEvents pnlHeaderText As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents lblSubtitle As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents lblTitle As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents pnlUtilities As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents tblUtilities As TableLayoutPanel
+    Friend WithEvents searchApps As DevExpress.XtraEditors.SearchControl
+    Friend WithEvents btnAssistant As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btnNotifications As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents btnWarnings As DevExpress.XtraEditors.SimpleButton
+    Friend WithEvents separatorHeader As DevExpress.XtraEditors.SeparatorControl
+    Friend WithEvents pnlAppsViewport As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents pnlAppsAndFooter As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents pnlReligiousWorkspaceFooterHost As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents religiousPanelWorkspaceHorizontal As UcSilaReligiousPanelHorizontal
+    Friend WithEvents scrollApps As DevExpress.XtraEditors.XtraScrollableControl
+    Friend WithEvents tblAppsCenter As TableLayoutPanel
+    Friend WithEvents pnlAppsSurface As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents tblHomeSections As TableLayoutPanel
+    Friend WithEvents lblApplicationsSection As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents gridApps As DevExpress.XtraGrid.GridControl
+    Friend WithEvents tileViewApps As DevExpress.XtraGrid.Views.Tile.TileView
+    Friend WithEvents colKey As DevExpress.XtraGrid.Columns.TileViewColumn
+    Friend WithEvents colCaption As DevExpress.XtraGrid.Columns.TileViewColumn
+    Friend WithEvents colDescription As DevExpress.XtraGrid.Columns.TileViewColumn
+    Friend WithEvents colTileImage As DevExpress.XtraGrid.Columns.TileViewColumn
+    Friend WithEvents separatorSections As DevExpress.XtraEditors.SeparatorControl
+    Friend WithEvents lblShortcutsSection As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents pnlShortcutsHost As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents shortcutRibbonSurface As UcSilaWorkspaceShortcutRibbonSurface
+    Friend WithEvents groupShortcutSurface As UcSilaWorkspaceShortcutRibbonSurface
+    Friend WithEvents lblGroupShortcuts As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents separatorAdministration As DevExpress.XtraEditors.SeparatorControl
+    Friend WithEvents gridAdministration As DevExpress.XtraGrid.GridControl
+    Friend WithEvents tileViewAdministration As DevExpress.XtraGrid.Views.Tile.TileView
+    Friend WithEvents colAdministrationKey As DevExpress.XtraGrid.Columns.TileViewColumn
+    Friend WithEvents colAdministrationCaption As DevExpress.XtraGrid.Columns.TileViewColumn
+    Friend WithEvents colAdministrationDescription As DevExpress.XtraGrid.Columns.TileViewColumn
+    Friend WithEvents colAdministrationTileImage As DevExpress.XtraGrid.Columns.TileViewColumn
+    Friend WithEvents colUtilityCaptionLine1 As DevExpress.XtraGrid.Columns.TileViewColumn
+    Friend WithEvents colUtilityCaptionLine2 As DevExpress.XtraGrid.Columns.TileViewColumn
+    Friend WithEvents picWorkspaceLogo As DevExpress.XtraEditors.PictureEdit
+    Friend WithEvents pnlMyDay As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents pnlMyDayHeader As DevExpress.XtraEditors.PanelControl
+    Friend WithEvents lblMyDayTitle As DevExpress.XtraEditors.LabelControl
+End Class

@@ -1,0 +1,14 @@
+''' <summary>
+''' Captions, columns, colors and metric keys all come from InitializeComponent.
+''' </summary>
+Public Class UcWorkspaceForeignCurrencyDashboard
+    Inherits UcWorkspaceModuleDashboard
+
+    Public Sub New()
+
+        ' This call is required by the designer.
+        InitializeComponent()
+
+    End Sub
+
+End Class

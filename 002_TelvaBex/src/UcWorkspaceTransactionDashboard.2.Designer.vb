@@ -1,0 +1,54 @@
+Partial Class UcWorkspaceTransactionDashboard
+    Inherits DevExpress.XtraEditors.XtraUserControl
+
+    Protected Friend WithEvents pnlFilters As DevExpress.XtraEditors.PanelControl
+    Protected Friend WithEvents workspaceFilterBar As UcVelratoWorkspaceFilterBar
+    Protected Friend WithEvents pnlDrilldown As DevExpress.XtraEditors.PanelControl
+    Protected Friend WithEvents btnClearDrilldown As DevExpress.XtraEditors.SimpleButton
+    Protected Friend WithEvents lblActiveDrilldown As DevExpress.XtraEditors.LabelControl
+    Protected Friend WithEvents pnlError As DevExpress.XtraEditors.PanelControl
+    Protected Friend WithEvents lblError As DevExpress.XtraEditors.LabelControl
+    Protected Friend WithEvents btnErrorRetry As DevExpress.XtraEditors.SimpleButton
+    Protected Friend WithEvents kpiTable As DevExpress.XtraLayout.LayoutControl
+    Protected Friend WithEvents pnlMetric1 As UcVelratoWorkspaceMetricCard
+    Protected Friend WithEvents pnlMetric2 As UcVelratoWorkspaceMetricCard
+    Protected Friend WithEvents pnlMetric3 As UcVelratoWorkspaceMetricCard
+    Protected Friend WithEvents pnlMetric4 As UcVelratoWorkspaceMetricCard
+    Protected Friend WithEvents pnlMetric5 As UcVelratoWorkspaceMetricCard
+    Protected Friend WithEvents pnlMetric6 As UcVelratoWorkspaceMetricCard
+    Protected Friend WithEvents kpiRoot As DevExpress.XtraLayout.LayoutControlGroup
+    Protected Friend WithEvents kpiFlowGroup As DevExpress.XtraLayout.LayoutControlGroup
+    Protected Friend WithEvents layoutMetric1 As DevExpress.XtraLayout.LayoutControlItem
+    Protected Friend WithEvents layoutMetric2 As DevExpress.XtraLayout.LayoutControlItem
+    Protected Friend WithEvents layoutMetric3 As DevExpress.XtraLayout.LayoutControlItem
+    Protected Friend WithEvents layoutMetric4 As DevExpress.XtraLayout.LayoutControlItem
+    Protected Friend WithEvents layoutMetric5 As DevExpress.XtraLayout.LayoutControlItem
+    Protected Friend WithEvents layoutMetric6 As DevExpress.XtraLayout.LayoutControlItem
+    Protected Friend WithEvents analyticsTable As DevExpress.Utils.Layout.TablePanel
+    Protected Friend WithEvents pnlChart As DevExpress.XtraEditors.PanelControl
+    Protected Friend WithEvents chartTrend As DevExpress.XtraCharts.ChartControl
+    Protected Friend WithEvents pnlTrendDimensions As System.Windows.Forms.FlowLayoutPanel
+    Protected Friend WithEvents btnTrendDaily As DevExpress.XtraEditors.CheckButton
+    Protected Friend WithEvents btnTrendHourly As DevExpress.XtraEditors.CheckButton
+    Protected Friend WithEvents btnTrendWeekday As DevExpress.XtraEditors.CheckButton
+    Protected Friend WithEvents btnDimensionBook As DevExpress.XtraEditors.CheckButton
+    Protected Friend WithEvents btnDimensionStatus As DevExpress.XtraEditors.CheckButton
+    Protected Friend WithEvents btnDimensionPayment As DevExpress.XtraEditors.CheckButton
+    Protected Friend WithEvents lblChartTitle As DevExpress.XtraEditors.LabelControl
+    Protected Friend WithEvents pnlTopAccounts As DevExpress.XtraEditors.PanelControl
+    Protected Friend WithEvents pnlAccountAnalysisSelector As System.Windows.Forms.FlowLayoutPanel
+    Protected Friend WithEvents btnPrimaryAnalysis As DevExpress.XtraEditors.CheckButton
+    Protected Friend WithEvents btnSecondaryAnalysis As DevExpress.XtraEditors.CheckButton
+    Protected Friend WithEvents splitAccountAnalysis As DevExpress.XtraEditors.SplitContainerControl
+    Protected Friend WithEvents lblTopAccountsTitle As DevExpress.XtraEditors.LabelControl
+    Protected Friend WithEvents gcTopAccounts As DevExpress.XtraGrid.GridControl
+    Protected Friend WithEvents gvTopAccounts As DevExpress.XtraGrid.Views.Grid.GridView
+    Protected Friend WithEvents colTopAccountName As DevExpress.XtraGrid.Columns.GridColumn
+    Protected Friend WithEvents colTopCount As DevExpress.XtraGrid.Columns.GridColumn
+    Protected Friend WithEvents colTopValue As DevExpress.XtraGrid.Columns.GridColumn
+    Protected Friend WithEvents gcSecondaryAccounts As DevExpress.XtraGrid.GridControl
+    Protected Friend WithEvents gvSecondaryAccounts As DevExpress.XtraGrid.Views.Grid.GridView
+    Protected Friend WithEvents colSecondaryAccountName As DevExpress.XtraGrid.Columns.GridColumn
+    Protected Friend WithEvents colSecondaryCount As DevExpress.XtraGrid.Columns.GridColumn
+    Protected Friend WithEvents colSecondaryValue As DevExpress.XtraGrid.Columns.GridColumn
+End Class

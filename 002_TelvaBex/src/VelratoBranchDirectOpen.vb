@@ -1,0 +1,7 @@
+''' <summary>
+''' Carries a local branch profile together with a flag for reaching its copy.
+''' </summary>
+Public NotInheritable Class VelratoBranchDirectOpen
+    Public Property Profile As VelratoBranchLocalProfile
+    Public Property CopyReachable As Boolean
+End Class

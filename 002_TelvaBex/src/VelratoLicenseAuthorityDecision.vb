@@ -1,0 +1,9 @@
+''' <summary>
+''' Plain data holder. ResultCode starts empty rather than Nothing.
+''' </summary>
+Public NotInheritable Class VelratoLicenseAuthorityDecision
+    Public Property Kind As VelratoLicenseAuthorityKind
+    Public Property ResultCode As String = String.Empty
+    Public Property StopScope As VelratoLicenseStopScope
+    Public Property ConfirmedAtUtc As Date?
+End Class

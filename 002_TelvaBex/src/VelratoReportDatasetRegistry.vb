@@ -1,0 +1,30 @@
+''' <summary>سجل موصولات مصادر البيانات — يجمع المزوّدات النشطة ويقدّم الكتالوج والـ Describe.</summary>
+Friend NotInheritable Class VelratoReportDatasetRegistry
+    Private Shared ReadOnly Providers As VelratoReportDatasetProvider() = {New VelratoInvoiceHeadersProvider(), New VelratoInvoiceLinesProvider(), New VelratoReceiptsProvider(), New VelratoTrialBalanceProvider(), New VelratoAccountStatementProvider(), New VelratoReportAccountBalancesProvider(), New VelratoJournalLinesProvider(), New VelratoItemStockProvider()}
+
+    Private Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' Ids match ordinally, so case matters. Blank or unknown ids give Nothing.
+    ''' </summary>
+    Public Shared Function Find(datasetId As String) As VelratoReportDatasetProvider
+        If String.IsNullOrWhiteSpace(datasetId) Then Return Nothing
+        For Each p In Providers
+            If String.Equals(p.Id, datasetId, StringComparison.Ordinal) Then Return p
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Describe runs on every call, so measures that depend on amount permission reflect the
+    ''' current user. A null context yields an empty catalogue.
+    ''' </summary>
+    Public Shared Function Catalog(ctx As VelratoReportStudioContext) As List(Of VelratoReportDatasetMetadata)
+        Dim l As New List(Of VelratoReportDatasetMetadata)()
+        For Each p In Providers
+            If ctx IsNot Nothing AndAlso ctx.ReportAllowed(p.ReportFlag) Then l.Add(p.Describe(ctx))
+        Next
+        Return l
+    End Function
+End Class

@@ -1,0 +1,142 @@
+Imports System.ComponentModel
+Imports DevExpress.XtraBars
+Imports DevExpress.XtraEditors
+
+Partial Class VelratoStoreSettingsControl
+    Inherits UserControl
+
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        If disposing AndAlso menuComponents IsNot Nothing Then
+            menuComponents.Dispose()
+        End If
+
+        MyBase.Dispose(disposing)
+    End Sub
+
+    Private Sub InitializeComponent()
+
+        Me.SuspendLayout()
+        Me.Font = New Drawing.Font("Segoe UI", 9.0!)
+        Me.AutoScaleDimensions = New Drawing.SizeF(7.0!, 15.0!)
+        Me.AutoScaleMode = AutoScaleMode.Font
+        Me.Name = "VelratoStoreSettingsControl"
+        Me.Dock = DockStyle.Fill
+        Me.RightToLeft = RightToLeft.Yes
+        Me.Size = New Drawing.Size(900, 460)
+
+        body = New Panel With {.Name = "StoreBody", .Dock = DockStyle.Fill, .AutoScroll = True, .Padding = New Padding(0, 2, 0, 2)}
+
+        statusLine = New LabelControl() With {.Name = "StoreStatus"}
+        VelratoStoreChrome.ConfigureStatus(statusLine, "StoreStatus", "")
+
+        commandBar = New VelratoStoreCommandBar() With {.Name = "StoreCommands"}
+        setupButton = New VelratoStoreCommand(VelratoStoreAction.Setup, False)
+        saveButton = New VelratoStoreCommand(VelratoStoreAction.SaveSettings, False)
+        healthButton = New VelratoStoreCommand(VelratoStoreAction.Health, False)
+        ordersButton = New VelratoStoreCommand(VelratoStoreAction.Orders, False)
+        bulkButton = New VelratoStoreCommand(VelratoStoreAction.Bulk, False)
+        moreButton = New VelratoStoreCommand(VelratoStoreAction.More, False)
+        commandBar.Controls.AddRange({moreButton, bulkButton, ordersButton, healthButton, saveButton, setupButton})
+
+        menuComponents = New Container()
+        menuManager = New BarManager(menuComponents) With {.Form = Me, .RightToLeft = DevExpress.Utils.DefaultBoolean.True}
+        moreMenu = New PopupMenu(menuComponents) With {.Manager = menuManager}
+        policiesItem = New VelratoStoreMenuItem(VelratoStoreAction.Policies)
+        sqlAccountItem = New VelratoStoreMenuItem(VelratoStoreAction.SqlAccount)
+        retryItem = New VelratoStoreMenuItem(VelratoStoreAction.Retry)
+        syncItem = New VelratoStoreMenuItem(VelratoStoreAction.Sync)
+        importItem = New VelratoStoreMenuItem(VelratoStoreAction.Import)
+        upgradeItem = New VelratoStoreMenuItem(VelratoStoreAction.Upgrade)
+        logItem = New VelratoStoreMenuItem(VelratoStoreAction.Log)
+        helpItem = New VelratoStoreMenuItem(VelratoStoreAction.Help)
+        menuManager.Items.AddRange({policiesItem, sqlAccountItem, retryItem, syncItem, importItem, upgradeItem, logItem, helpItem})
+        moreMenu.AddItems({policiesItem, sqlAccountItem, retryItem, syncItem, importItem, upgradeItem, logItem, helpItem})
+        moreMenu.ItemLinks(2).BeginGroup = True : moreMenu.ItemLinks(4).BeginGroup = True : moreMenu.ItemLinks(6).BeginGroup = True
+
+        Dim widths = {32, 32, 32}
+        connectionGroup = New GroupControl()
+        VelratoStoreChrome.ConfigureGroup(connectionGroup, "StoreConnectionGroup", "الربط بالمتجر (من صفحة الموصل في لوحة المتجر)", widths)
+        Dim connectionGrid = New TableLayoutPanel()
+        VelratoStoreChrome.ConfigurePairs(connectionGrid, "StoreConnectionGrid", 2, 165, widths)
+        endpoint = New TextEdit()
+        VelratoStoreChrome.ConfigureText(endpoint, "StoreEndpoint", "mystore.shop.example", True, False)
+        endpoint.ToolTip = "اكتب نطاق متجرك فقط، ويكمل سيلا رابط الاستقبال وحده عند مغادرة الخانة. ويمكن لصق صفحة الموصل كلها هنا فتتوزع القيم الثلاث."
+        VelratoStoreChrome.PlaceField(connectionGrid, "نطاق المتجر :", endpoint, 0, 0, 2)
+        key = New TextEdit()
+        VelratoStoreChrome.ConfigureText(key, "StoreKeyId", "Key ID", True, False)
+        VelratoStoreChrome.PlaceField(connectionGrid, "معرف الموصل :", key, 0, 1, 1)
+        secret = New TextEdit()
+        VelratoStoreChrome.ConfigureText(secret, "StoreSecret", "اتركه فارغًا للإبقاء على المفتاح المحفوظ", True, False)
+        secret.Properties.UseSystemPasswordChar = True
+        secret.ToolTip = "يُحفظ مشفرًا على هذا الجهاز؛ الإرسال يعمل من خدمات سيلا على الجهاز الرئيسي فقط."
+        VelratoStoreChrome.PlaceField(connectionGrid, "مفتاح التوقيع :", secret, 1, 1, 1)
+        integrationEnabled = New ToggleSwitch()
+        VelratoStoreChrome.PlaceToggle(connectionGrid, integrationEnabled, "StoreEnabled", "تفعيل التكامل مع المتجر", 0, 2)
+        allowLocal = New ToggleSwitch()
+        VelratoStoreChrome.PlaceToggle(connectionGrid, allowLocal, "StoreAllowLocalHttp", "متجر تجريبي على هذا الجهاز (http محلي فقط)", 1, 2)
+        connectionGroup.Controls.Add(connectionGrid)
+
+        Dim pairWidths = {32, 32, 32, 32}
+        salesGroup = New GroupControl()
+        VelratoStoreChrome.ConfigureGroup(salesGroup, "StoreSalesGroup", "الدفاتر والمخزن والحساب والأسعار الافتراضية", pairWidths)
+        Dim salesGrid = New TableLayoutPanel()
+        VelratoStoreChrome.ConfigurePairs(salesGrid, "StoreSalesGrid", 2, 165, pairWidths)
+        store = New VelratoStoreChoice() With {.Name = "StoreWarehouse"}
+        VelratoStoreChrome.PlaceField(salesGrid, "مخزن المتجر :", store, 0, 0, 1)
+        sales = New VelratoStoreChoice() With {.Name = "StoreSalesBook"}
+        VelratoStoreChrome.PlaceField(salesGrid, "دفتر المبيعات :", sales, 1, 0, 1)
+        preliminary = New VelratoStoreChoice() With {.Name = "StorePreliminaryBook"}
+        VelratoStoreChrome.PlaceField(salesGrid, "دفتر المبدئيات :", preliminary, 0, 1, 1)
+        account = New VelratoStoreLookup() With {.Name = "StoreGuestAccount"}
+        VelratoStoreChrome.PlaceField(salesGrid, "حساب ضيف المتجر :", account, 1, 1, 1)
+        guest = New VelratoStorePriceChoice(False) With {.Name = "StoreGuestPrice"}
+        VelratoStoreChrome.PlaceField(salesGrid, "سعر الضيف الافتراضي :", guest, 0, 2, 1)
+        member = New VelratoStorePriceChoice(False) With {.Name = "StoreMemberPrice"}
+        VelratoStoreChrome.PlaceField(salesGrid, "سعر المسجل الافتراضي :", member, 1, 2, 1)
+        shipping = New VelratoStoreLookup() With {.Name = "StoreShippingItem", .IsItem = True}
+        VelratoStoreChrome.PlaceField(salesGrid, "صنف رسوم الشحن :", shipping, 0, 3, 1)
+        bootstrap = New ToggleSwitch()
+        VelratoStoreChrome.PlaceToggle(salesGrid, bootstrap, "StoreBootstrap", "تمت مطابقة الأصناف المنشورة مع المتجر", 1, 3)
+        salesGroup.Controls.Add(salesGrid)
+
+        body.Controls.Add(salesGroup)
+        body.Controls.Add(connectionGroup)
+        Me.Controls.Add(body)
+        Me.Controls.Add(statusLine)
+        Me.Controls.Add(commandBar)
+
+        Me.ResumeLayout(False)
+    End Sub
+
+    Friend body As Panel
+    Friend statusLine As LabelControl
+    Friend connectionGroup As GroupControl
+    Friend salesGroup As GroupControl
+    Friend commandBar As VelratoStoreCommandBar
+    Friend saveButton As VelratoStoreCommand
+    Friend ordersButton As VelratoStoreCommand
+    Friend bulkButton As VelratoStoreCommand
+    Friend moreButton As VelratoStoreCommand
+    Friend setupButton As VelratoStoreCommand
+    Friend healthButton As VelratoStoreCommand
+    Friend moreMenu As PopupMenu
+    Private menuManager As BarManager
+    Friend policiesItem As VelratoStoreMenuItem
+    Friend retryItem As VelratoStoreMenuItem
+    Friend syncItem As VelratoStoreMenuItem
+    Friend importItem As VelratoStoreMenuItem
+    Friend upgradeItem As VelratoStoreMenuItem
+    Friend sqlAccountItem As VelratoStoreMenuItem
+    Friend logItem As VelratoStoreMenuItem
+    Friend helpItem As VelratoStoreMenuItem
+    Private menuComponents As IContainer
+    Friend integrationEnabled As ToggleSwitch
+    Friend bootstrap As ToggleSwitch
+    Friend allowLocal As ToggleSwitch
+    Friend endpoint As TextEdit
+    Friend key As TextEdit
+    Friend secret As TextEdit
+    Friend store, preliminary, sales As VelratoStoreChoice
+    Friend account, shipping As VelratoStoreLookup
+    Friend guest, member As VelratoStorePriceChoice
+End Class

@@ -1,0 +1,43 @@
+Public Class MVWhatsAppSessionLogsPage
+	Public Property CurrentPage As Integer
+
+	Public Property Data As List(Of MVWhatsAppSessionLog)
+
+	Public Property FirstPageUrl As String
+
+	''' <summary>
+	''' Nullable because Newtonsoft throws when a JSON null meets a non-nullable Integer.
+	''' </summary>
+	Public Property From As Integer?
+
+	Public Property LastPage As Integer
+
+	Public Property LastPageUrl As String
+
+	Public Property NextPageUrl As String
+
+	Public Property Path As String
+
+	Public Property PerPage As Integer
+
+	Public Property PrevPageUrl As String
+
+	''' <summary>
+	''' The brackets escape the To keyword.
+	''' </summary>
+	Public Property [To] As Integer?
+
+	Public Property Total As Integer
+End Class
+
+''' <summary>
+''' Implicitly Friend, so not visible outside this assembly.
+''' </summary>
+Class MVWhatsAppSessionLogsResponse
+
+       Public Property Success As Boolean
+
+       Public Property Data As MVWhatsAppSessionLogsPage
+
+       Public Property Message As String
+   End Class
