@@ -29,11 +29,11 @@ Public NotInheritable Class SilaImportHeaderDetector
 #Region "بناء خريطة المرادفات"
 
     ''' <summary>يبني خريطة "رأس/مرادف مُطَبَّع" إلى اسم الحقل الداخلي.</summary>
-    Public Shared Function BuildAliasMap(columns As IList(Of SilaImportColumnDefinition)) As Dictionary(Of String, String)
+    Public Shared Function BuildAliasMap(columns As IList(Of VelratoImportColumnDefinition)) As Dictionary(Of String, String)
         ' Ordinal comparison is used because keys are already normalized by HeaderKey before they
         ' are stored or looked up.
         Dim aliases As New Dictionary(Of String, String)(StringComparer.Ordinal)
-        For Each column As SilaImportColumnDefinition In columns
+        For Each column As VelratoImportColumnDefinition In columns
             AddAlias(aliases, column.FieldName, column.FieldName)
             AddAlias(aliases, column.Caption, column.FieldName)
             For Each aliasName As String In column.Aliases
@@ -64,8 +64,8 @@ Public NotInheritable Class SilaImportHeaderDetector
 #Region "الاكتشاف"
 
     ''' <summary>يكتشف صف الرؤوس داخل صفوف الخلايا مع مطابقة المرادفات.</summary>
-    Public Shared Function Detect(cells As IList(Of String()), columns As IList(Of SilaImportColumnDefinition)) As SilaImportHeaderDetection
-        Dim detection As New SilaImportHeaderDetection
+    Public Shared Function Detect(cells As IList(Of String()), columns As IList(Of VelratoImportColumnDefinition)) As VelratoImportHeaderDetection
+        Dim detection As New VelratoImportHeaderDetection
         If cells Is Nothing OrElse cells.Count = 0 Then Return detection
 
         Dim aliases As Dictionary(Of String, String) = BuildAliasMap(columns)
@@ -119,8 +119,8 @@ Public NotInheritable Class SilaImportHeaderDetector
     End Function
 
     ''' <summary>يبني الاكتشاف على سطر رؤوس محدد صراحةً، بلا فحص.</summary>
-    Public Shared Function DetectAt(cells As IList(Of String()), columns As IList(Of SilaImportColumnDefinition), headerRowIndex As Integer) As SilaImportHeaderDetection
-        Dim detection As New SilaImportHeaderDetection
+    Public Shared Function DetectAt(cells As IList(Of String()), columns As IList(Of VelratoImportColumnDefinition), headerRowIndex As Integer) As VelratoImportHeaderDetection
+        Dim detection As New VelratoImportHeaderDetection
         If cells Is Nothing OrElse cells.Count = 0 Then Return detection
         Dim maxColumns As Integer = 0
         For Each source As String() In cells
@@ -178,11 +178,11 @@ Public NotInheritable Class SilaImportHeaderDetector
     End Function
 
     ''' <summary>يبني المطابقة من الصف الرأسي، أو بالموضع إن لم يوجد صف رؤوس.</summary>
-    Private Shared Function BuildDetection(detection As SilaImportHeaderDetection,
+    Private Shared Function BuildDetection(detection As VelratoImportHeaderDetection,
                                            cells As IList(Of String()),
-                                           columns As IList(Of SilaImportColumnDefinition),
+                                           columns As IList(Of VelratoImportColumnDefinition),
                                            aliases As Dictionary(Of String, String),
-                                           bestRow As Integer) As SilaImportHeaderDetection
+                                           bestRow As Integer) As VelratoImportHeaderDetection
         ' SourceColumnCount is the widest row, so columns beyond the header row's length are still
         ' visited. Their header is read as "" and they end up unmapped.
         Dim maxColumns As Integer = detection.SourceColumnCount
@@ -210,7 +210,7 @@ Public NotInheritable Class SilaImportHeaderDetector
             detection.IsPositional = True
             ' Positional mapping follows the visible column order. Ignored columns never receive a
             ' column, and source columns past the visible count stay unmapped.
-            Dim ordered As List(Of SilaImportColumnDefinition) = VisibleOrder(columns)
+            Dim ordered As List(Of VelratoImportColumnDefinition) = VisibleOrder(columns)
             For columnIndex As Integer = 0 To maxColumns - 1
                 If columnIndex < ordered.Count Then
                     detection.Map(columnIndex) = ordered(columnIndex).FieldName
@@ -232,15 +232,15 @@ Public NotInheritable Class SilaImportHeaderDetector
 
     ''' <summary>يطبّق مطابقة يدوية (رقم عمود المصدر إلى اسم الحقل) على الاكتشاف؛
     ''' الحقل غير المعروف أو المكرر يُترك عموده بلا مطابقة.</summary>
-    Public Shared Sub ApplyMapping(detection As SilaImportHeaderDetection,
+    Public Shared Sub ApplyMapping(detection As VelratoImportHeaderDetection,
                                    mapping As IDictionary(Of Integer, String),
-                                   columns As IList(Of SilaImportColumnDefinition))
+                                   columns As IList(Of VelratoImportColumnDefinition))
         ' ApplyMapping replaces the whole map. Mapping keys at or beyond SourceColumnCount are
         ' ignored.
         detection.Map.Clear()
         detection.UnmappedSourceColumns.Clear()
         Dim knownFields As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-        For Each column As SilaImportColumnDefinition In columns
+        For Each column As VelratoImportColumnDefinition In columns
             knownFields.Add(column.FieldName)
         Next
         Dim usedFields As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
@@ -261,10 +261,10 @@ Public NotInheritable Class SilaImportHeaderDetector
 
     ''' <summary>يجمع المرادفات المتعارضة بين الحقول في رسائل.<br/>
     ''' كل احتكاك بين حقلين يُذكر برسالة؛ في خريطة المرادفات يبقى أول مُسجَّل.</summary>
-    Public Shared Function FindAliasCollisions(columns As IList(Of SilaImportColumnDefinition)) As List(Of String)
+    Public Shared Function FindAliasCollisions(columns As IList(Of VelratoImportColumnDefinition)) As List(Of String)
         Dim seen As New Dictionary(Of String, String)(StringComparer.Ordinal)
         Dim collisions As New List(Of String)
-        For Each column As SilaImportColumnDefinition In columns
+        For Each column As VelratoImportColumnDefinition In columns
             Dim texts As New List(Of String) From {column.FieldName, column.Caption}
             texts.AddRange(column.Aliases)
             For Each text As String In texts
@@ -310,9 +310,9 @@ Public NotInheritable Class SilaImportHeaderDetector
 #Region "مساعدات"
 
     ''' <summary>الأعمدة غير المتجاهلة بترتيبها.</summary>
-    Public Shared Function VisibleOrder(columns As IList(Of SilaImportColumnDefinition)) As List(Of SilaImportColumnDefinition)
-        Dim ordered As New List(Of SilaImportColumnDefinition)
-        For Each column As SilaImportColumnDefinition In columns
+    Public Shared Function VisibleOrder(columns As IList(Of VelratoImportColumnDefinition)) As List(Of VelratoImportColumnDefinition)
+        Dim ordered As New List(Of VelratoImportColumnDefinition)
+        For Each column As VelratoImportColumnDefinition In columns
             If Not column.Ignored Then ordered.Add(column)
         Next
         Return ordered
@@ -352,11 +352,11 @@ Public NotInheritable Class SilaImportHeaderDetector
         Return False
     End Function
 
-    Private Shared Sub FillMissingRequired(detection As SilaImportHeaderDetection,
-                                           columns As IList(Of SilaImportColumnDefinition))
+    Private Shared Sub FillMissingRequired(detection As VelratoImportHeaderDetection,
+                                           columns As IList(Of VelratoImportColumnDefinition))
         detection.MissingRequired.Clear()
         Dim mapped As New HashSet(Of String)(detection.Map.Values, StringComparer.OrdinalIgnoreCase)
-        For Each column As SilaImportColumnDefinition In columns
+        For Each column As VelratoImportColumnDefinition In columns
             If column.Required AndAlso Not mapped.Contains(column.FieldName) Then detection.MissingRequired.Add(column.FieldName)
         Next
     End Sub
@@ -544,7 +544,7 @@ Public NotInheritable Class SilaImportLoadPlan
     Public Property SourceName As String = ""
 
     ''' <summary>اكتشاف الرؤوس.</summary>
-    Public Property Detection As SilaImportHeaderDetection
+    Public Property Detection As VelratoImportHeaderDetection
 
     ''' <summary>صفوف غير جدولية يجب أن تُتجاهل دون أن تُعامل كبيانات.</summary>
     Public ReadOnly Property SkipRows As New HashSet(Of Integer)

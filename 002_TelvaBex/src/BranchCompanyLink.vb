@@ -78,7 +78,7 @@ Public NotInheritable Class SilaBranchCompanyLink
         End If
 
         Try
-            Dim Link As SilaBranchSeedLink =
+            Dim Link As VelratoBranchSeedLink =
                 SilaBranchSeedService.ReadCompanyLink(branchConnectionString)
             If Link Is Nothing Then
                 Return Made("no_link", NoLinkLine)

@@ -140,7 +140,7 @@ Public Module FendaTraedAssetPostingService
         ' Takes the latest non-deleted voucher number of this book by QaidID. Its next serial is
         ' the fallback passed to the numbering service.
         Dim preview = "SELECT TOP(1) DocumentNo FROM TblQaidNo WHERE DocumentType=" & documentType & " AND ISNULL(Del,0)<>1 ORDER BY QaidID DESC"
-        Dim saveNum As String = SilaDocumentNumbering.NextOrClassic(FendaTraedAssetUnitOfWork.Connection, FendaTraedAssetUnitOfWork.Transaction, documentType, GetNextSerial(Convert.ToString(FendaTraedAssetUnitOfWork.Value(preview, "DocumentNo"))), Nothing)
+        Dim saveNum As String = VelratoDocumentNumbering.NextOrClassic(FendaTraedAssetUnitOfWork.Connection, FendaTraedAssetUnitOfWork.Transaction, documentType, GetNextSerial(Convert.ToString(FendaTraedAssetUnitOfWork.Value(preview, "DocumentNo"))), Nothing)
         ' If no document number is produced, the sequence identity is used as the visible number.
         If saveNum.Trim = "" Then saveNum = qaidNo.ToString
 

@@ -860,7 +860,7 @@ Public Module FendaTraedAssetUiSupport
         SilaGridPrint.PrepareRightToLeft(gridLink)
         ' Sets right-to-left layout on the link after PrepareRightToLeft, for the Arabic captions.
         gridLink.RightToLeftLayout = True
-        Dim reportFrame = New SilaReportFrameInfo() With {
+        Dim reportFrame = New VelratoReportFrameInfo() With {
             .Title = documentTitle,
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

@@ -10,7 +10,7 @@ Friend NotInheritable Class FendaTraedAssetUnitOfWork
     <ThreadStatic> Private Shared _current As FendaTraedAssetUnitOfWork
     Private ReadOnly _connection As SqlConnection
     Private ReadOnly _transaction As SqlTransaction
-    Private ReadOnly _history As New List(Of SilaUserHistoryBatchEntry)
+    Private ReadOnly _history As New List(Of VelratoUserHistoryBatchEntry)
     Private ReadOnly _connectionString As String
     Private _commitAttempted As Boolean
     Private _committed As Boolean

@@ -1,5 +1,5 @@
 Public NotInheritable Class FendaTraedAssetsWorkspaceDashboardProvider
-    Inherits SilaWorkspaceModuleDashboardProviderBase
+    Inherits VelratoWorkspaceModuleDashboardProviderBase
     Implements ISilaWorkspacePagedModuleDashboardProvider
 
     Public Overrides ReadOnly Property ProviderKey As String
@@ -8,7 +8,7 @@ Public NotInheritable Class FendaTraedAssetsWorkspaceDashboardProvider
         End Get
     End Property
 
-    Public Overrides Async Function LoadAsync(ByVal context As SilaWorkspaceModuleDashboardContext, ByVal cancellationToken As Threading.CancellationToken) As Threading.Tasks.Task(Of SilaWorkspaceModuleDashboardSnapshot)
+    Public Overrides Async Function LoadAsync(ByVal context As VelratoWorkspaceModuleDashboardContext, ByVal cancellationToken As Threading.CancellationToken) As Threading.Tasks.Task(Of SilaWorkspaceModuleDashboardSnapshot)
         ' A missing context is treated as allowed to see amounts, so only an explicit
         ' CanViewAmounts = False hides them.
         Dim amountsVisible = context Is Nothing OrElse context.CanViewAmounts
@@ -62,15 +62,15 @@ Public NotInheritable Class FendaTraedAssetsWorkspaceDashboardProvider
         ' summaryRow is Nothing when the metrics query returned no rows, for example after a load
         ' error.
         Dim summaryRow = If(summary.Rows.Count = 0, Nothing, summary.Rows(0))
-        Dim snapshot = New SilaWorkspaceModuleDashboardSnapshot With {.AccentColor = Drawing.Color.FromArgb(36, 111, 168), .ChartRows = chart.Rows, .MetricsErrorMessage = metrics.ErrorMessage, .ChartErrorMessage = chart.ErrorMessage, .DetailRows = New DataTable(), .ChartTitle = "حالة الأصول الثابتة", .ChartBinding = New SilaWorkspaceChartBindingDefinition With {.ArgumentMember = "Argument", .ValueMember = "MetricValue", .ArgumentCaption = "حالة الأصل", .ValueCaption = "عدد الأصول", .ArgumentFormatString = "{A}", .ValueFormatString = "{V:N0}"}, .DetailTitle = "أحدث حركات الأصول", .ChartKind = SilaWorkspaceModuleChartKind.Pie, .EmptyMessage = "لا توجد حركات أصول ضمن الفترة المحددة."}
+        Dim snapshot = New SilaWorkspaceModuleDashboardSnapshot With {.AccentColor = Drawing.Color.FromArgb(36, 111, 168), .ChartRows = chart.Rows, .MetricsErrorMessage = metrics.ErrorMessage, .ChartErrorMessage = chart.ErrorMessage, .DetailRows = New DataTable(), .ChartTitle = "حالة الأصول الثابتة", .ChartBinding = New SilaWorkspaceChartBindingDefinition With {.ArgumentMember = "Argument", .ValueMember = "MetricValue", .ArgumentCaption = "حالة الأصل", .ValueCaption = "عدد الأصول", .ArgumentFormatString = "{A}", .ValueFormatString = "{V:N0}"}, .DetailTitle = "أحدث حركات الأصول", .ChartKind = VelratoWorkspaceModuleChartKind.Pie, .EmptyMessage = "لا توجد حركات أصول ضمن الفترة المحددة."}
         SetDetailColumns(snapshot, {
             DetailColumn("FixedAssetID", "TblFixedAssetMovement.FixedAssetID", -1, "", False, False, False, DevExpress.Data.SummaryItemType.None, ""), DetailColumn("كود الأصل", "TblFixedAsset.AssetCode", 0, "", False, True, False, DevExpress.Data.SummaryItemType.None, ""), DetailColumn("الأصل", "TblFixedAsset.AssetName", 1, "", False, True, False, DevExpress.Data.SummaryItemType.None, ""), DetailColumn("التاريخ", "TblFixedAssetMovement.MovementDate", 2, "dd/MM/yyyy", False, True, False, DevExpress.Data.SummaryItemType.None, ""), DetailColumn("نوع الحركة", "TblFixedAssetMovement.MovementType", 3, "", False, True, False, DevExpress.Data.SummaryItemType.None, ""), DetailColumn("التكلفة", "TblFixedAssetMovement.CostAmount", 4, "N3", True, True, False, DevExpress.Data.SummaryItemType.None, "SystemCurrency"), DetailColumn("القيمة الدفترية", "TblFixedAssetMovement.BookValueAmount", 5, "N3", True, True, False, DevExpress.Data.SummaryItemType.None, "SystemCurrency"), DetailColumn("المتحصلات", "TblFixedAssetMovement.ProceedsAmount", 6, "N3", True, True, False, DevExpress.Data.SummaryItemType.None, "SystemCurrency"), DetailColumn("الحالة", "TblFixedAssetMovement.IsApproved", 7, "", False, True, False, DevExpress.Data.SummaryItemType.None, ""), DetailColumn("البيان", "TblFixedAssetMovement.MovementNote", 8, "", False, True, False, DevExpress.Data.SummaryItemType.None, "")})
-        AddMetric(snapshot, "إجمالي الأصول", Number(summaryRow, "AssetCount"), SilaWorkspaceMetricKind.Count, "AssetCount", False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(TblFixedAsset) WHERE Del<>1", "FixedAsset", "")
-        AddMetric(snapshot, "الأصول العاملة", Number(summaryRow, "ActiveCount"), SilaWorkspaceMetricKind.Count, "ActiveCount", False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(TblFixedAsset) WHERE status is active", "FixedAsset", "")
-        AddMetric(snapshot, "التكلفة الرأسمالية", Number(summaryRow, "CapitalizedCost"), SilaWorkspaceMetricKind.Amount, "CapitalizedCost", True, If(amountsVisible, SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.Restricted), "", "", "CurrentState", "SUM(TblFixedAsset.CapitalizedCost)", "FixedAsset", "")
-        AddMetric(snapshot, "مجمع الإهلاك", Number(summaryRow, "AccumulatedDepreciation"), SilaWorkspaceMetricKind.Amount, "AccumulatedDepreciation", True, If(amountsVisible, SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.Restricted), "", "", "CurrentState", "SUM(TblFixedAsset.AccumulatedDepreciation)", "FixedAsset", "")
-        AddMetric(snapshot, "القيمة الدفترية", Number(summaryRow, "BookValue"), SilaWorkspaceMetricKind.Amount, "BookValue", True, If(amountsVisible, SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.Restricted), "", "", "CurrentState", "CapitalizedCost - AccumulatedDepreciation", "FixedAsset", "")
-        AddMetric(snapshot, "حركات الفترة", Number(summaryRow, "MovementCount"), SilaWorkspaceMetricKind.Count, "MovementCount", False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(TblFixedAssetMovement) within period", "FixedAssetMovement", "")
+        AddMetric(snapshot, "إجمالي الأصول", Number(summaryRow, "AssetCount"), VelratoWorkspaceMetricKind.Count, "AssetCount", False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(TblFixedAsset) WHERE Del<>1", "FixedAsset", "")
+        AddMetric(snapshot, "الأصول العاملة", Number(summaryRow, "ActiveCount"), VelratoWorkspaceMetricKind.Count, "ActiveCount", False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(TblFixedAsset) WHERE status is active", "FixedAsset", "")
+        AddMetric(snapshot, "التكلفة الرأسمالية", Number(summaryRow, "CapitalizedCost"), VelratoWorkspaceMetricKind.Amount, "CapitalizedCost", True, If(amountsVisible, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.Restricted), "", "", "CurrentState", "SUM(TblFixedAsset.CapitalizedCost)", "FixedAsset", "")
+        AddMetric(snapshot, "مجمع الإهلاك", Number(summaryRow, "AccumulatedDepreciation"), VelratoWorkspaceMetricKind.Amount, "AccumulatedDepreciation", True, If(amountsVisible, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.Restricted), "", "", "CurrentState", "SUM(TblFixedAsset.AccumulatedDepreciation)", "FixedAsset", "")
+        AddMetric(snapshot, "القيمة الدفترية", Number(summaryRow, "BookValue"), VelratoWorkspaceMetricKind.Amount, "BookValue", True, If(amountsVisible, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.Restricted), "", "", "CurrentState", "CapitalizedCost - AccumulatedDepreciation", "FixedAsset", "")
+        AddMetric(snapshot, "حركات الفترة", Number(summaryRow, "MovementCount"), VelratoWorkspaceMetricKind.Count, "MovementCount", False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(TblFixedAssetMovement) within period", "FixedAssetMovement", "")
         ' The alert appears only for unapproved movements inside the period. A count of zero adds
         ' no alert.
         If Number(summaryRow, "PendingMovementCount") > 0 Then AddAlert(snapshot, "حركات أصول غير معتمدة", Number(summaryRow, "PendingMovementCount").ToString("N0", Globalization.CultureInfo.CurrentCulture) & " حركة أصول ضمن الفترة ما زالت معلقة.", "الأصول الثابتة")
@@ -81,7 +81,7 @@ Public NotInheritable Class FendaTraedAssetsWorkspaceDashboardProvider
     ''' The filters and drilldown handling must match LoadAsync, so paging lists the same movements
     ''' as the dashboard.
     ''' </summary>
-    Public Async Function LoadMovementPageAsync(ByVal context As SilaWorkspaceModuleDashboardContext, ByVal cancellationToken As Threading.CancellationToken) As Threading.Tasks.Task(Of SilaWorkspaceMovementPage) Implements ISilaWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
+    Public Async Function LoadMovementPageAsync(ByVal context As VelratoWorkspaceModuleDashboardContext, ByVal cancellationToken As Threading.CancellationToken) As Threading.Tasks.Task(Of VelratoWorkspaceMovementPage) Implements ISilaWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
         Dim amountsVisible = context Is Nothing OrElse context.CanViewAmounts
         Dim movementWhere = " ISNULL(m.Del,0)<>1" & DateFilter("m.MovementDate", context)
         Dim searchWhere = SearchFilter(context, {"a.AssetCode", "a.AssetName", "m.MovementType", "m.MovementNote"})

@@ -24,7 +24,7 @@ Friend NotInheritable Class VelratoFinalAccountsLine
     ''' NodeId identifies a structure node.
     ''' AccountId identifies a GL line or a real account under a structure node.
     ''' </summary>
-    Friend Sub New(ByVal nodeId As Integer, ByVal parentNodeId As Integer, ByVal level As Integer, ByVal depth As Integer, ByVal accountId As System.Nullable(Of Long), ByVal caption As String, ByVal partialAmount As System.Nullable(Of Decimal), ByVal totalAmount As Decimal, ByVal hasChildren As Boolean, ByVal kind As VelratoFinalAccountsLineKind)
+    Friend Sub New(ByVal nodeId As Integer, ByVal parentNodeId As Integer, ByVal level As Integer, ByVal depth As Integer, ByVal accountId As System.Nullable(Of Long), ByVal caption As String, ByVal partialAmount As System.Nullable(Of Decimal), ByVal totalAmount As Decimal, ByVal hasChildren As Boolean, ByVal kind As SilaFinalAccountsLineKind)
         Me._NodeId = nodeId
         Me._ParentNodeId = parentNodeId
         Me._Level = level
@@ -79,9 +79,9 @@ Friend NotInheritable Class VelratoFinalAccountsLine
             ' Any parent line is a summary whatever its Kind. The three computed kinds are
             ' summaries even without children. This is independent of the column, so a
             ' childless GrossProfit line under a parent is both partial and summary.
-            Return Me.HasChildren OrElse Me.Kind = VelratoFinalAccountsLineKind.GrossProfit OrElse Me.Kind = VelratoFinalAccountsLineKind.NetProfit OrElse Me.Kind = VelratoFinalAccountsLineKind.BalanceDifference
+            Return Me.HasChildren OrElse Me.Kind = SilaFinalAccountsLineKind.GrossProfit OrElse Me.Kind = SilaFinalAccountsLineKind.NetProfit OrElse Me.Kind = SilaFinalAccountsLineKind.BalanceDifference
         End Get
     End Property
 
-    Public ReadOnly Property Kind As VelratoFinalAccountsLineKind
+    Public ReadOnly Property Kind As SilaFinalAccountsLineKind
 End Class

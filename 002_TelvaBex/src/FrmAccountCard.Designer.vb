@@ -1,6 +1,6 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Class FrmAccountCard
-    Inherits SilaAccountEditorForm
+    Inherits VelratoAccountEditorForm
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()>
@@ -28,7 +28,7 @@ Partial Class FrmAccountCard
         Me.AccountRegisterHost = New DevExpress.XtraEditors.PanelControl()
         Me.AccountEditorHost = New DevExpress.XtraEditors.PanelControl()
         Me.HeaderLabel = New DevExpress.XtraEditors.LabelControl()
-        Me.AccountSecrecyEditor = New SilaDocumentClassificationEditor()
+        Me.AccountSecrecyEditor = New VelratoDocumentClassificationEditor()
         Me.AccountCommands = New DevExpress.XtraEditors.PanelControl()
         Me.SaveAccount = New DevExpress.XtraEditors.SimpleButton()
         Me.DeleteAccount = New DevExpress.XtraEditors.SimpleButton()
@@ -1462,5 +1462,5 @@ Partial Class FrmAccountCard
     Private CardFieldsCarColorCaption As DevExpress.XtraEditors.LabelControl
     Private CardFieldsCarMeterCaption As DevExpress.XtraEditors.LabelControl
     Private CardFieldsCarMoreInfoCaption As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents AccountSecrecyEditor As SilaDocumentClassificationEditor
+    Friend WithEvents AccountSecrecyEditor As VelratoDocumentClassificationEditor
 End Class

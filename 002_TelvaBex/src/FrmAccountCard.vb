@@ -2,7 +2,7 @@ Imports DevExpress.Utils
 Imports DevExpress.XtraBars
 
 Friend NotInheritable Class FrmAccountCard
-    Inherits SilaAccountEditorForm
+    Inherits VelratoAccountEditorForm
 
     Public Sub New()
         InitializeComponent()

@@ -29,7 +29,7 @@ Partial Class FrmAccountTxnCategories
         Me.HeaderLabel = New DevExpress.XtraEditors.LabelControl()
         Me.DescriptionLabel = New DevExpress.XtraEditors.LabelControl()
         Me.Grid = New DevExpress.XtraGrid.GridControl()
-        Me.SaveStatus = New VelratoSaveStatusBar()
+        Me.SaveStatus = New SilaSaveStatusBar()
         Me.View = New DevExpress.XtraGrid.Views.Grid.GridView()
         Me.RepoName = New DevExpress.XtraEditors.Repository.RepositoryItemTextEdit()
         Me.RepoAccount = New DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit()
@@ -217,5 +217,5 @@ Partial Class FrmAccountTxnCategories
     Friend WithEvents BtnSave As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents BtnDelete As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents StatusLabel As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
 End Class

@@ -13,7 +13,7 @@ Imports ZaldaTor.Modules
 Public Class FrmAccountTxnCategories
 
     Private _table As DataTable
-    Private _rights As TelvaBex.VelratoAccountTxnRights
+    Private _rights As TelvaBex.SilaAccountTxnRights
 
     Public Sub New()
         InitializeComponent()
@@ -28,7 +28,7 @@ Public Class FrmAccountTxnCategories
 
     Private Sub FormShown(sender As Object, e As EventArgs) Handles Me.Shown
         Try
-            _rights = TelvaBex.VelratoAccountTxnRights.FromCurrentSession()
+            _rights = TelvaBex.SilaAccountTxnRights.FromCurrentSession()
             ' Throwing sends this to the Catch below, which shows the message and closes the form
             ' before any data loads.
             If Not _rights.CanManageCategories Then _

@@ -468,7 +468,7 @@ Public Class FrmAdmissionBoard
             SilaGridPrint.PrepareRightToLeft(pcl)
             pcl.RightToLeftLayout = True
             Dim showRooms As Boolean = Tabs.SelectedTabPage Is TabRooms
-            Dim info As New SilaReportFrameInfo With {
+            Dim info As New VelratoReportFrameInfo With {
                 .Title = If(showRooms, "الغرف والأسرّة", "المرضى المقيمون"),
                 .PrintedBy = Convert.ToString(TelvaBexModule.UserCaption),
                 .PrintedAt = Now

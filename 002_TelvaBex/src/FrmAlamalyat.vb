@@ -62,7 +62,7 @@ Partial Public Class FrmAlamalyat
     ''' Friend lets any class in the assembly reach the controls directly.
     ''' </summary>
     Friend WithEvents HeaderLabel As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents ClassificationEditor As TelvaBex.SilaDocumentClassificationEditor
+    Friend WithEvents ClassificationEditor As TelvaBex.VelratoDocumentClassificationEditor
     Friend WithEvents DescriptionLabel As DevExpress.XtraEditors.LabelControl
     Friend WithEvents Body As System.Windows.Forms.Panel
     Friend WithEvents Tabs As DevExpress.XtraTab.XtraTabControl

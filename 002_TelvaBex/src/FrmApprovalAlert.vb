@@ -113,7 +113,7 @@ Public Class FrmApprovalAlert
     ''' Ensure-alert for drafts left unfinished by an abnormal program exit. Idempotent, so
     ''' it is re-invoked on every startup until each leftover is opened (and done normally).
     ''' </summary>
-    Friend Shared Sub ReportLeftoverDrafts(ByVal leftovers As IList(Of VelratoInvoiceApprovalLeftover))
+    Friend Shared Sub ReportLeftoverDrafts(ByVal leftovers As IList(Of SilaInvoiceApprovalLeftover))
         For Each leftover In leftovers
             AddExtraRow(RowKindLeftover, leftover.FatoraID, leftover.Sheet, leftover.BookType,
                         If(leftover.DocumentNo.Trim() = "", leftover.FatoraID.ToString(
@@ -129,7 +129,7 @@ Public Class FrmApprovalAlert
     Private Shared Sub AddExtraRow(ByVal kind As String, ByVal fatoraId As Long, ByVal sheet As Long,
                                    ByVal bookType As Long, ByVal documentNo As String,
                                    ByVal screenTitle As String, ByVal reason As String,
-                                   ByVal leftover As VelratoInvoiceApprovalLeftover,
+                                   ByVal leftover As SilaInvoiceApprovalLeftover,
                                    Optional ByVal source As String = "",
                                    Optional ByVal retryReceipt As Boolean = False,
                                    Optional ByVal otherPrintFailure As String = "")
@@ -185,8 +185,8 @@ Public Class FrmApprovalAlert
         Public RetryReceipt As Boolean
         Public OtherPrintFailure As String = ""
 
-        Public Entry As VelratoInvoiceApprovalEntry
-        Public Leftover As VelratoInvoiceApprovalLeftover
+        Public Entry As SilaInvoiceApprovalEntry
+        Public Leftover As SilaInvoiceApprovalLeftover
     End Class
 
     Public Sub New()
@@ -315,7 +315,7 @@ Public Class FrmApprovalAlert
         If row Is Nothing Then Return Nothing
         Dim kind As String = Convert.ToString(row("RowKind"), System.Globalization.CultureInfo.InvariantCulture)
         If kind = RowKindFailed Then
-            Dim entry = TryCast(row("Entry"), VelratoInvoiceApprovalEntry)
+            Dim entry = TryCast(row("Entry"), SilaInvoiceApprovalEntry)
             ' Ledger rows are wrapped in a new object with an empty CompanySource, so
             ' IsCurrentCompany accepts them. Extras are returned as the stored object, which
             ' AcknowledgeFocusedRow removes by reference.

@@ -34,9 +34,9 @@ Partial Public Class FrmArchiveCenter
     ''' </summary>
     Private Function SelectedFiles() As List(Of VelratoArchiveFileRef)
         Dim view = CType(FileGrid.MainView, ColumnView)
-        Dim selected = view.GetSelectedRows().Select(Function(handle) TryCast(view.GetRow(handle), VelratoArchiveCenterRow)).Where(Function(row) row IsNot Nothing).Select(Function(row) row.File).ToList()
+        Dim selected = view.GetSelectedRows().Select(Function(handle) TryCast(view.GetRow(handle), SilaArchiveCenterRow)).Where(Function(row) row IsNot Nothing).Select(Function(row) row.File).ToList()
         If selected.Count = 0 Then
-            Dim focused = TryCast(view.GetFocusedRow(), VelratoArchiveCenterRow)
+            Dim focused = TryCast(view.GetFocusedRow(), SilaArchiveCenterRow)
             If focused IsNot Nothing Then selected.Add(focused.File)
         End If
         Return selected
@@ -124,7 +124,7 @@ Partial Public Class FrmArchiveCenter
                 target = selected.FirstOrDefault()
             Else
                 target = New VelratoArchiveFileRef With {
-                    .Storage = VelratoArchiveStorageKind.General,
+                    .Storage = SilaArchiveStorageKind.General,
                     .SourceKey = "general",
                     .DocumentID = currentFilter.FolderID,
                     .DocumentType = -2147483000L
@@ -243,7 +243,7 @@ Partial Public Class FrmArchiveCenter
             For Each file In files
                 ' Each row gets its own placeholder render because ReleaseRowImages disposes every
                 ' row thumbnail individually.
-                rows.Add(New VelratoArchiveCenterRow(file) With {.Thumbnail = SvgBitmap.Create(FilePlaceholder).Render(New Size(72, 72), Nothing, DefaultBoolean.Default, DefaultBoolean.Default)})
+                rows.Add(New SilaArchiveCenterRow(file) With {.Thumbnail = SvgBitmap.Create(FilePlaceholder).Render(New Size(72, 72), Nothing, DefaultBoolean.Default, DefaultBoolean.Default)})
             Next
             rows.RaiseListChangedEvents = True
             FileGrid.DataSource = rows
@@ -255,7 +255,7 @@ Partial Public Class FrmArchiveCenter
         End Try
     End Sub
 
-    Private Sub PublishThumbnail(row As VelratoArchiveCenterRow, ByRef thumbnail As Image, version As Integer)
+    Private Sub PublishThumbnail(row As SilaArchiveCenterRow, ByRef thumbnail As Image, version As Integer)
         ' Results from an older search generation, or arriving after the form released its
         ' resources, are dropped. The caller then still owns the image.
         If thumbnail IsNot Nothing AndAlso Not closed AndAlso version = generation Then
@@ -350,7 +350,7 @@ Partial Public Class FrmArchiveCenter
                 target = SelectedFiles().FirstOrDefault()
             Else
                 target = New VelratoArchiveFileRef With {
-                    .Storage = VelratoArchiveStorageKind.General,
+                    .Storage = SilaArchiveStorageKind.General,
                     .SourceKey = "general",
                     .DocumentID = currentFilter.FolderID,
                     .DocumentType = -2147483000L

@@ -12,23 +12,23 @@ Partial Public Class FrmArchiveCenter
         binding = True
         ' Expanded branches are captured before the nodes are cleared and matched back by filter
         ' key after the rebuild, since the new nodes are different objects.
-        Dim expandedKeys = NavigationTree.GetNodeList().Where(Function(n) n.Expanded).Select(Function(n) FilterKey(TryCast(n.Tag, SilaArchiveSearchRequest))).ToHashSet()
+        Dim expandedKeys = NavigationTree.GetNodeList().Where(Function(n) n.Expanded).Select(Function(n) FilterKey(TryCast(n.Tag, VelratoArchiveSearchRequest))).ToHashSet()
         Dim currentKey = FilterKey(currentFilter)
 
         NavigationTree.BeginUnboundLoad()
         Try
             NavigationTree.Nodes.Clear()
             Dim allNode = NavigationTree.AppendNode(New Object() {"كل الملفات"}, Nothing)
-            allNode.Tag = New SilaArchiveSearchRequest()
+            allNode.Tag = New VelratoArchiveSearchRequest()
             allNode.StateImageIndex = 0
 
             Dim generalNode = NavigationTree.AppendNode(New Object() {"المجلدات العامة"}, Nothing)
-            generalNode.Tag = New SilaArchiveSearchRequest() With {.Source = "general"}
+            generalNode.Tag = New VelratoArchiveSearchRequest() With {.Source = "general"}
             generalNode.StateImageIndex = 1
             Dim folderNodes As New Dictionary(Of Long, TreeListNode)()
             For Each row As DataRow In folders.Rows
                 Dim folderNode = NavigationTree.AppendNode(New Object() {CStr(row("Name"))}, generalNode)
-                folderNode.Tag = New SilaArchiveSearchRequest() With {.Source = "general", .FolderID = CLng(row("FolderID"))}
+                folderNode.Tag = New VelratoArchiveSearchRequest() With {.Source = "general", .FolderID = CLng(row("FolderID"))}
                 folderNode.StateImageIndex = 1
                 folderNodes(CLng(row("FolderID"))) = folderNode
             Next
@@ -40,12 +40,12 @@ Partial Public Class FrmArchiveCenter
             Next
             For Each row As DataRow In sources.Rows
                 Dim sourceNode = NavigationTree.AppendNode(New Object() {CStr(row("SourceName"))}, Nothing)
-                sourceNode.Tag = New SilaArchiveSearchRequest() With {.Source = CStr(row("SourceKey"))}
+                sourceNode.Tag = New VelratoArchiveSearchRequest() With {.Source = CStr(row("SourceKey"))}
                 sourceNode.StateImageIndex = 2
                 AddBranchPlaceholder(sourceNode)
             Next
             generalNode.Expanded = folders.Rows.Count > 0
-            NavigationTree.FocusedNode = NavigationTree.GetNodeList().FirstOrDefault(Function(n) FilterKey(TryCast(n.Tag, SilaArchiveSearchRequest)) = currentKey)
+            NavigationTree.FocusedNode = NavigationTree.GetNodeList().FirstOrDefault(Function(n) FilterKey(TryCast(n.Tag, VelratoArchiveSearchRequest)) = currentKey)
             If NavigationTree.FocusedNode Is Nothing Then NavigationTree.FocusedNode = allNode
         Finally
             NavigationTree.EndUnboundLoad()
@@ -55,7 +55,7 @@ Partial Public Class FrmArchiveCenter
         ' Expansion is restored after binding is cleared, so AfterExpand runs and lazily reloads
         ' source branches that were open.
         For Each node In NavigationTree.GetNodeList().ToArray()
-            If expandedKeys.Contains(FilterKey(TryCast(node.Tag, SilaArchiveSearchRequest))) Then node.Expanded = True
+            If expandedKeys.Contains(FilterKey(TryCast(node.Tag, VelratoArchiveSearchRequest))) Then node.Expanded = True
         Next
         NewFolder.Visible = If(currentFilter.FolderID > 0, store.HasFolderRight(currentFilter.FolderID, SilaArchiveFolderRights.Manage), store.CanCreateRoot())
     End Function
@@ -70,10 +70,10 @@ Partial Public Class FrmArchiveCenter
     Private Async Function PopulateBranchAsync(ByVal parent As TreeListNode, ByVal page As Integer) As Task
         ' The branchLoading set stops a second load of the same parent while one is running.
         If Not branchLoading.Add(parent) Then Return
-        Dim parentFilter = TryCast(parent.Tag, SilaArchiveSearchRequest)
+        Dim parentFilter = TryCast(parent.Tag, VelratoArchiveSearchRequest)
         If parentFilter Is Nothing OrElse parentFilter.Source = "general" Then branchLoading.Remove(parent) : Return
         Try
-            Dim filter As New SilaArchiveSearchRequest() With {.Source = parentFilter.Source, .SheetID = parentFilter.SheetID, .DocumentID = parentFilter.DocumentID, .Page = page}
+            Dim filter As New VelratoArchiveSearchRequest() With {.Source = parentFilter.Source, .SheetID = parentFilter.SheetID, .DocumentID = parentFilter.DocumentID, .Page = page}
             Dim rows = Await Task.Run(Function() store.GetNodes(filter))
             ' A reload during the fetch can replace the parent node, so the result is dropped if
             ' the parent is gone.
@@ -89,7 +89,7 @@ Partial Public Class FrmArchiveCenter
                     NavigationTree.DeleteNode(old)
                 Next
                 For Each row As DataRow In rows.AsEnumerable().Take(100)
-                    Dim childFilter As New SilaArchiveSearchRequest() With {.Source = parentFilter.Source, .SheetID = CLng(row("DocumentType")), .DocumentID = CLng(row("DocumentID"))}
+                    Dim childFilter As New VelratoArchiveSearchRequest() With {.Source = parentFilter.Source, .SheetID = CLng(row("DocumentType")), .DocumentID = CLng(row("DocumentID"))}
                     Dim title = CStr(row("SheetName"))
                     If parentFilter.SheetID > 0 Then
                         title = If(String.IsNullOrWhiteSpace(CStr(row("RecordTitle"))), "السجل " & childFilter.DocumentID.ToString(), CStr(row("RecordTitle")))

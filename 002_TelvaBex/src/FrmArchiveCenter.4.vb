@@ -67,7 +67,7 @@ Partial Public Class FrmArchiveCenter
         If e.Node IsNot Nothing AndAlso Equals(e.Node.Tag, "pending") Then Return
         currentFilter = If(TryCast(e.Node?.Tag, VelratoArchiveSearchRequest), New VelratoArchiveSearchRequest())
         currentPage = 0
-        FolderAccess.Available = currentFilter.FolderID > 0 AndAlso store.HasFolderRight(currentFilter.FolderID, VelratoArchiveFolderRights.Manage)
+        FolderAccess.Available = currentFilter.FolderID > 0 AndAlso store.HasFolderRight(currentFilter.FolderID, SilaArchiveFolderRights.Manage)
         NewFolder.Visible = If(currentFilter.FolderID > 0, FolderAccess.Available, store.CanCreateRoot())
         Await SearchAsync()
         Await CheckAudioAvailabilityAsync()

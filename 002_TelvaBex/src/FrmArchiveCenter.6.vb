@@ -10,7 +10,7 @@ Imports ZaldaTor.Core
 Partial Public Class FrmArchiveCenter
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Private Async Sub LoadThumbnail(ByVal row As VelratoArchiveCenterRow)
+    Private Async Sub LoadThumbnail(ByVal row As SilaArchiveCenterRow)
         If row Is Nothing OrElse row.ThumbnailLoaded OrElse closed OrElse store Is Nothing Then Return
         ' The key includes the generation, so a load started for an earlier search does not block
         ' the same file after a new search. Repeat requests within one generation are skipped.
@@ -57,7 +57,7 @@ Partial Public Class FrmArchiveCenter
         ' A folder ID of zero or less means no saved general folder. Permission is then checked
         ' against the first selected file.
         Dim target As VelratoArchiveFileRef = If(currentFilter.FolderID <= 0L, SelectedFiles().FirstOrDefault(),
-            New VelratoArchiveFileRef With {.Storage = VelratoArchiveStorageKind.General, .SourceKey = "general",
+            New VelratoArchiveFileRef With {.Storage = SilaArchiveStorageKind.General, .SourceKey = "general",
                 .DocumentID = currentFilter.FolderID, .DocumentType = -2147483000L})
         If target Is Nothing Then Return
         Try
@@ -100,7 +100,7 @@ Partial Public Class FrmArchiveCenter
         If data Is Nothing Then Return
         Dim selected = SelectedFiles()
         Dim target As VelratoArchiveFileRef = If(folder <= 0L, selected.FirstOrDefault(),
-            New VelratoArchiveFileRef With {.Storage = VelratoArchiveStorageKind.General, .SourceKey = "general",
+            New VelratoArchiveFileRef With {.Storage = SilaArchiveStorageKind.General, .SourceKey = "general",
                 .DocumentID = folder, .DocumentType = -2147483000L})
         If target Is Nothing Then Throw New InvalidOperationException("اختر مجلدًا عامًا أو سجلًا محفوظًا قبل الإضافة.")
         ' Permission is checked before anything is staged or the dialog opens. A denied user gets
@@ -110,7 +110,7 @@ Partial Public Class FrmArchiveCenter
         End Using
         ' Staged paths are removed when this block ends, so they stay valid only until the dialog
         ' closes.
-        Using staging = New VelratoArchiveStaging()
+        Using staging = New SilaArchiveStaging()
             Dim linkedData As New DataObject()
             If data.GetDataPresent(DataFormats.FileDrop) Then
                 Dim linkedFiles = DirectCast(data.GetData(DataFormats.FileDrop), String())

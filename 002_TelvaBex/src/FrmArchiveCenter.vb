@@ -42,10 +42,10 @@ Partial Public Class FrmArchiveCenter
     Friend WithEvents ExportFiles As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents PrepareSearch As DevExpress.XtraEditors.SimpleButton
 
-    Private store As SilaArchiveCenterStore
+    Private store As VelratoArchiveCenterStore
     Private closed As Boolean
     Private previewIdentity As String = ""
-    Private currentFilter As New SilaArchiveSearchRequest
+    Private currentFilter As New VelratoArchiveSearchRequest
     Private ReadOnly searchDelay As New Timer With {.Interval = 400}
     Private ReadOnly staging As New SilaArchiveStaging
     Private ReadOnly rows As New BindingList(Of SilaArchiveCenterRow)
@@ -72,7 +72,7 @@ Partial Public Class FrmArchiveCenter
         AddHandler FileGrid.DoubleClick, AddressOf OpenFileClicked
         AddHandler FileGrid.MouseUp, AddressOf FileGridMouseUp
         ' Starts the details area in its empty state before any row is selected.
-        UpdateFileDetails(New List(Of SilaArchiveFileRef))
+        UpdateFileDetails(New List(Of VelratoArchiveFileRef))
     End Sub
 
     Private Sub ClassificationAccessInvalidated(sender As Object, e As EventArgs)
@@ -84,7 +84,7 @@ Partial Public Class FrmArchiveCenter
         Dispose()
     End Sub
 
-    Public Sub Configure(source As SilaArchiveCenterStore)
+    Public Sub Configure(source As VelratoArchiveCenterStore)
         ' The store can be set only once. A second call throws and keeps the first store.
         If store IsNot Nothing Then Throw New InvalidOperationException("Archive context is fixed.")
         store = source

@@ -1,6 +1,6 @@
 Partial Public Class FrmArchiveEditor
     Inherits DevExpress.XtraEditors.XtraForm
-    Public Property Recipe As VelratoArchiveDrawingRecipe
+    Public Property Recipe As SilaArchiveDrawingRecipe
     Public ReadOnly Property OutputPath As String
     Private ReadOnly original As String
     Private ReadOnly output As String
@@ -13,7 +13,7 @@ Partial Public Class FrmArchiveEditor
         InitializeComponent()
         original = source : output = target
         pdf = IO.Path.GetExtension(source).Equals(".pdf", StringComparison.OrdinalIgnoreCase)
-        Recipe = VelratoArchiveDrawingRecipe.Parse(edits) : baseline = Recipe.Serialize()
+        Recipe = SilaArchiveDrawingRecipe.Parse(edits) : baseline = Recipe.Serialize()
         If pdf Then
             Using processor As New DevExpress.Pdf.PdfDocumentProcessor
                 processor.LoadDocument(original)
@@ -89,7 +89,7 @@ Partial Public Class FrmArchiveEditor
             If source.Count = 0 Then Return
             ' LoadPage rebinds Canvas.Edits to the new Recipe, because the replaced recipe's page
             ' is no longer the one being edited.
-            target.Push(Recipe.Serialize()) : Recipe = VelratoArchiveDrawingRecipe.Parse(source.Pop()) : LoadPage() : Return
+            target.Push(Recipe.Serialize()) : Recipe = SilaArchiveDrawingRecipe.Parse(source.Pop()) : LoadPage() : Return
         ElseIf sender Is EditPrevious OrElse sender Is EditNext Then
             pageNumber = Math.Max(0, Math.Min(pageCount - 1, pageNumber + If(sender Is EditNext, 1, -1))) : LoadPage() : Return
         ElseIf sender Is EditZoomIn OrElse sender Is EditZoomOut Then

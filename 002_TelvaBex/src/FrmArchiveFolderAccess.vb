@@ -1,10 +1,10 @@
 Imports DevExpress.XtraEditors
 
 Partial Public Class FrmArchiveFolderAccess
-  Private ReadOnly store As SilaArchiveCenterStore
+  Private ReadOnly store As VelratoArchiveCenterStore
   Private ReadOnly folder As Long
 
-  Public Sub New(source As SilaArchiveCenterStore, id As Long)
+  Public Sub New(source As VelratoArchiveCenterStore, id As Long)
     InitializeComponent()
     store = source : folder = id
     ' Single throws unless exactly one folder has this id.

@@ -1,9 +1,9 @@
 Imports DevExpress.XtraEditors
 
 Partial Public Class FrmArchiveIndexJobs
-  Private ReadOnly store As SilaArchiveCenterStore
+  Private ReadOnly store As VelratoArchiveCenterStore
 
-  Public Sub New(source As SilaArchiveCenterStore)
+  Public Sub New(source As VelratoArchiveCenterStore)
     InitializeComponent()
     store = source
     Reload()
@@ -13,7 +13,7 @@ Partial Public Class FrmArchiveIndexJobs
     Dim jobs = store.ReadIndexJobs()
     For Each row As DataRow In jobs.Rows
       ' State codes are replaced by captions, so the bound table never holds the raw codes.
-      row("State") = SilaArchiveCenterStore.SearchStateCaption(CStr(row("State")))
+      row("State") = VelratoArchiveCenterStore.SearchStateCaption(CStr(row("State")))
     Next
     JobsGrid.DataSource = jobs
   End Sub

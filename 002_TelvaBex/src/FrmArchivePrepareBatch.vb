@@ -1,10 +1,10 @@
 Imports DevExpress.Utils
 
 Public Class FrmArchivePrepareBatch
-    Private ReadOnly batch As List(Of VelratoArchiveEntry)
+    Private ReadOnly batch As List(Of SilaArchiveEntry)
     Private contentProbe As Func(Of Boolean)
 
-    Public Sub New(files As List(Of VelratoArchiveEntry))
+    Public Sub New(files As List(Of SilaArchiveEntry))
         InitializeComponent()
         batch = files
         BatchGrid.DataSource = batch
@@ -15,7 +15,7 @@ Public Class FrmArchivePrepareBatch
 
     ' Preparation stays disabled until the probe reports that content search is available;
     ' saving the files only remains possible in every case.
-    Public Sub New(files As List(Of VelratoArchiveEntry), probe As Func(Of Boolean))
+    Public Sub New(files As List(Of SilaArchiveEntry), probe As Func(Of Boolean))
         Me.New(files)
         contentProbe = probe
         SetPreparationAvailable(False, "جارٍ التحقق من إتاحة بحث المحتوى؛ يمكنك اختيار حفظ الملفات فقط.")

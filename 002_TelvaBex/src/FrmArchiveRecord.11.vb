@@ -26,8 +26,8 @@ Partial Public Class FrmArchiveRecord
             pendingRevisions.Remove(draft.Entry.IDNumber)
             message = "حُفظ الإصدار الجديد — " & draft.Description
 
-            Dim newEntry As New VelratoArchiveEntry With {.IDNumber = draft.Entry.IDNumber, .FileName = draft.Name, .LocalPath = draft.Path}
-            Using prepare As New FrmArchivePrepareBatch(New List(Of VelratoArchiveEntry) From {newEntry})
+            Dim newEntry As New SilaArchiveEntry With {.IDNumber = draft.Entry.IDNumber, .FileName = draft.Name, .LocalPath = draft.Path}
+            Using prepare As New FrmArchivePrepareBatch(New List(Of SilaArchiveEntry) From {newEntry})
                 If prepare.ShowDialog(Me) = DialogResult.OK Then Await QueuePreparationAsync(newEntry, draft.Request)
             End Using
             ' Preparation errors are shown alongside the success message and do not undo the saved
@@ -58,7 +58,7 @@ Partial Public Class FrmArchiveRecord
     End Function
 
     Private Async Sub ShowArchiveVersions(ByVal sender As Object, ByVal e As EventArgs) Handles MenuVersions.ItemClick
-        Dim entry As VelratoArchiveEntry = If(reviewReady AndAlso Not busy AndAlso currentEntry IsNot Nothing AndAlso currentEntry.IDNumber > 0, currentEntry, Nothing)
+        Dim entry As SilaArchiveEntry = If(reviewReady AndAlso Not busy AndAlso currentEntry IsNot Nothing AndAlso currentEntry.IDNumber > 0, currentEntry, Nothing)
         If entry Is Nothing Then Return
         Try
             Dim history As DataTable:history = Await Task.Run(Function() New VelratoArchiveSQL().ArchiveVersions(entry.IDNumber))
@@ -95,7 +95,7 @@ Partial Public Class FrmArchiveRecord
         Else
             Try
                 Dim sourceStore As VelratoArchiveFileStore = If(centerStore, VelratoArchiveCenterRuntime.CreateStore())
-                Dim reference As VelratoArchiveFileRef = If(centerReference, New VelratoArchiveFileRef() With {.Storage = CType(archiveStore.StorageKind, VelratoArchiveStorageKind), .DocumentID = TempDocumentID, .DocumentType = TempDocumentType, .SourceKey = ArchiveSourceKey})
+                Dim reference As VelratoArchiveFileRef = If(centerReference, New VelratoArchiveFileRef() With {.Storage = CType(archiveStore.StorageKind, SilaArchiveStorageKind), .DocumentID = TempDocumentID, .DocumentType = TempDocumentType, .SourceKey = ArchiveSourceKey})
                 Await Task.Run(Sub()
                                    ' Opening and immediately disposing the stream only tests read
                                    ' access. Any exception leaves recording unavailable.

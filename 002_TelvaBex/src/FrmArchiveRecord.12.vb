@@ -7,7 +7,7 @@ Partial Public Class FrmArchiveRecord
     Private Async Sub ArchiveLoaded(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             If Not serviceArchiveEnabled AndAlso Not GlobalVariables.FormAccess(CStr(Me.Tag), False) Then Throw New UnauthorizedAccessException("ترخيصك لا يدعم الأرشيف الإلكتروني.")
-            archiveStore = New VelratoArchiveStore(If(centerStore IsNot Nothing, centerStore.ConnectionString, If(serviceArchiveEnabled, scopedService.ConnectionString, MedicalClinicalSql.ConnectionString)), TempDocumentID, TempDocumentType, MedicalClinicalSql.UserNo, CType(If(centerReference Is Nothing, VelratoArchiveStorageKind.Document, centerReference.Storage), Integer), If(centerStore Is Nothing, Nothing, New Action(Of SqlConnection, SqlTransaction, String)(AddressOf AuthorizeCenter)))
+            archiveStore = New SilaArchiveStore(If(centerStore IsNot Nothing, centerStore.ConnectionString, If(serviceArchiveEnabled, scopedService.ConnectionString, MedicalClinicalSql.ConnectionString)), TempDocumentID, TempDocumentType, MedicalClinicalSql.UserNo, CType(If(centerReference Is Nothing, SilaArchiveStorageKind.Document, centerReference.Storage), Integer), If(centerStore Is Nothing, Nothing, New Action(Of SqlConnection, SqlTransaction, String)(AddressOf AuthorizeCenter)))
             HeaderLabel.Text = "الأرشيف الإلكتروني | " & TempLblTitel
             Text = HeaderLabel.Text
             archiveStore.SourceKey = ArchiveSourceKey
@@ -35,7 +35,7 @@ Partial Public Class FrmArchiveRecord
         EnsureContext(False)
         busy = True
         ApplyAvailability()
-        Dim refreshed As List(Of VelratoArchiveEntry)
+        Dim refreshed As List(Of SilaArchiveEntry)
         Try
             refreshed = Await Task.Run(AddressOf CollectArchive)
             If reviewReady Then
@@ -44,7 +44,7 @@ Partial Public Class FrmArchiveRecord
                     For Each row As DataRow In revisions.Rows
                         ' Revision rows with no matching entry are ignored; when one entry has
                         ' several rows, the last one wins.
-                        Dim match As VelratoArchiveEntry = refreshed.FirstOrDefault(Function(item) item.IDNumber = CLng(row("ArchiveID")))
+                        Dim match As SilaArchiveEntry = refreshed.FirstOrDefault(Function(item) item.IDNumber = CLng(row("ArchiveID")))
                         If match IsNot Nothing Then
                             match.ResolvedRevision = CType(row("RevisionID"), Guid)
                             match.RevisionNumber = CLng(row("VersionNumber"))
@@ -82,7 +82,7 @@ Partial Public Class FrmArchiveRecord
         If bindingFiles OrElse disposedArchive OrElse Disposing Then
             Exit Sub
         End If
-        Dim rowEntry As VelratoArchiveEntry = FocusedEntry()
+        Dim rowEntry As SilaArchiveEntry = FocusedEntry()
         ' Refocusing the same entry does not reload its preview.
         If rowEntry Is currentEntry Then
             Exit Sub
@@ -92,7 +92,7 @@ Partial Public Class FrmArchiveRecord
         Await PreviewEntryAsync(rowEntry)
     End Sub
 
-    Private Async Function PreviewEntryAsync(entry As VelratoArchiveEntry) As Task
+    Private Async Function PreviewEntryAsync(entry As SilaArchiveEntry) As Task
         ' Each call takes a new ticket; after the await, an older call whose ticket is stale
         ' returns, so a slow load never overwrites the preview of a file focused later.
         previewVersion += 1

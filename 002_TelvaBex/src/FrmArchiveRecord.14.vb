@@ -16,7 +16,7 @@ Partial Public Class FrmArchiveRecord
         Return Await SaveEntriesAsync(entries.Where(Function(x) x.IDNumber = 0).ToList())
     End Function
 
-    Private Async Function SaveEntriesAsync(chosen As List(Of VelratoArchiveEntry)) As Task(Of Boolean)
+    Private Async Function SaveEntriesAsync(chosen As List(Of SilaArchiveEntry)) As Task(Of Boolean)
         If busy OrElse scanning Then Return False
         Try
             EnsureContext(True)

@@ -21,7 +21,7 @@ Partial Public Class FrmArchiveRecord
     Private Function HasSavedRecordContext() As Boolean
         ' A saved record needs a store, a positive document ID and a positive document type. The
         ' General archive also accepts the exact type value -2147483000.
-        Return archiveStore IsNot Nothing AndAlso TempDocumentID > 0 AndAlso (TempDocumentType > 0 OrElse archiveStore.StorageKind = VelratoArchiveStorageKind.General AndAlso TempDocumentType = -2147483000)
+        Return archiveStore IsNot Nothing AndAlso TempDocumentID > 0 AndAlso (TempDocumentType > 0 OrElse archiveStore.StorageKind = SilaArchiveStorageKind.General AndAlso TempDocumentType = -2147483000)
     End Function
 #End Region
 #Region "Show"
@@ -61,10 +61,10 @@ Partial Public Class FrmArchiveRecord
     Public Sub ConfigureCenter(store As VelratoArchiveCenterStore, reference As VelratoArchiveFileRef)
         If archiveStore IsNot Nothing OrElse entries.Count > 0 OrElse centerStore IsNot Nothing Then Throw New InvalidOperationException("Configure before opening the archive.")
         If store Is Nothing OrElse reference Is Nothing Then Throw New ArgumentNullException("Archive context")
-        If reference.Storage = VelratoArchiveStorageKind.Source Then
+        If reference.Storage = SilaArchiveStorageKind.Source Then
             ' For Source storage, the reference is replaced by what ReadFile returns, and later
             ' steps use that result.
-            reference = store.ReadFile(reference, VelratoArchiveFolderRights.View)
+            reference = store.ReadFile(reference, SilaArchiveFolderRights.View)
             If reference.ServiceID <> Guid.Empty Then
                 ConfigureService(MedicalServiceExecutionService.LoadContext(store.ConnectionString, reference.ServiceID, store.UserID), False)
             End If
@@ -78,31 +78,31 @@ Partial Public Class FrmArchiveRecord
         centerStore = store
         centerReference = reference
         ' The source key is adopted only when it matches a registered source definition.
-        If reference.Storage = VelratoArchiveStorageKind.Source AndAlso VelratoArchiveSourceRegistry.Definitions().Any(Function(item) item.Key = reference.SourceKey) Then
+        If reference.Storage = SilaArchiveStorageKind.Source AndAlso VelratoArchiveSourceRegistry.Definitions().Any(Function(item) item.Key = reference.SourceKey) Then
             ArchiveSourceKey = reference.SourceKey
         End If
-        If reference.Storage = VelratoArchiveStorageKind.General Then
+        If reference.Storage = SilaArchiveStorageKind.General Then
             centerRights = store.EffectiveFolderRights(reference.DocumentID)
         Else
             Try
                 ' This call only probes for edit access. If it fails, rights drop to View and
                 ' Export. If it succeeds, centerRights is left as it was.
-                store.ReadFile(reference, VelratoArchiveFolderRights.Edit)
+                store.ReadFile(reference, SilaArchiveFolderRights.Edit)
             Catch
-                centerRights = VelratoArchiveFolderRights.View Or VelratoArchiveFolderRights.Export
+                centerRights = SilaArchiveFolderRights.View Or SilaArchiveFolderRights.Export
             End Try
         End If
         TempDocumentID = reference.DocumentID
         TempDocumentType = reference.DocumentType
-        TempLblTitel = If(reference.Storage = VelratoArchiveStorageKind.General, "الأرشيف العام", reference.SourceName + " / " + reference.SheetName)
+        TempLblTitel = If(reference.Storage = SilaArchiveStorageKind.General, "الأرشيف العام", reference.SourceName + " / " + reference.SheetName)
         ' This pins the selected revision of the referenced file.
         If reference.FileID > 0 Then selectedRevisions(reference.FileID) = reference.RevisionID
     End Sub
     Private Sub ApplyCenterAvailability()
         If centerStore Is Nothing Then Return
-        Dim canAddFile = (centerRights And VelratoArchiveFolderRights.Add) <> 0
-        Dim canEditFile = (centerRights And VelratoArchiveFolderRights.Edit) <> 0
-        Dim canExportFile = (centerRights And VelratoArchiveFolderRights.Export) <> 0
+        Dim canAddFile = (centerRights And SilaArchiveFolderRights.Add) <> 0
+        Dim canEditFile = (centerRights And SilaArchiveFolderRights.Edit) <> 0
+        Dim canExportFile = (centerRights And SilaArchiveFolderRights.Export) <> 0
         For Each addButton In New SimpleButton() {BtnRecordAudio, BtnAttachment, BtnPaste, BtnScanMulti, BtnVelratoScanner, BtnPhoneUpload}
             ' This is ANDed with the current visibility, so rights can only hide add buttons and
             ' never show one already hidden.
@@ -113,10 +113,10 @@ Partial Public Class FrmArchiveRecord
             item.Visibility = If(canExportFile, BarItemVisibility.Always, BarItemVisibility.Never)
         Next
         MenuEdit.Visibility = If(canEditFile, BarItemVisibility.Always, BarItemVisibility.Never)
-        MenuDelete.Visibility = If((centerRights And VelratoArchiveFolderRights.Delete) <> 0, BarItemVisibility.Always, BarItemVisibility.Never)
+        MenuDelete.Visibility = If((centerRights And SilaArchiveFolderRights.Delete) <> 0, BarItemVisibility.Always, BarItemVisibility.Never)
         MenuDeleteAll.Visibility = MenuDelete.Visibility
         ' The General archive has no groups, so all group and move actions are hidden.
-        If centerReference.Storage = VelratoArchiveStorageKind.General Then
+        If centerReference.Storage = SilaArchiveStorageKind.General Then
             BtnGroups.Visible = False
             For Each item In New BarItem() {MenuGroupNew, MenuGroupChild, MenuGroupRename, MenuGroupDelete, MenuMoveTo}
                 item.Visibility = BarItemVisibility.Never
@@ -132,7 +132,7 @@ Partial Public Class FrmArchiveRecord
             AuthorizeCenter(c, Nothing, "Export")
         End Using
     End Sub
-    Private Function FilterCenterFiles(rows As List(Of VelratoArchiveEntry)) As List(Of VelratoArchiveEntry)
+    Private Function FilterCenterFiles(rows As List(Of SilaArchiveEntry)) As List(Of SilaArchiveEntry)
         If centerStore Is Nothing Then Return rows
         Dim allowed = centerStore.AllowedRecordFiles(centerReference)
         ' A file is kept only if the store allows its storage key and ID and it is not a license

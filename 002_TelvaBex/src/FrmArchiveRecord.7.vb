@@ -244,7 +244,7 @@ Partial Public Class FrmArchiveRecord
     ''' A revision the user picked for this entry wins. Otherwise the first row is used, or
     ''' Guid.Empty when there are no rows, which ResolveRevision treats as the original file.
     ''' </summary>
-    Private Function RevisionChoice(entry As VelratoArchiveEntry, rows As DataTable) As Guid
+    Private Function RevisionChoice(entry As SilaArchiveEntry, rows As DataTable) As Guid
         Dim selected As Guid
         If Me.selectedRevisions.TryGetValue(entry.IDNumber, selected) Then Return selected
         Return If(rows.Rows.Count = 0, Guid.Empty, CType(rows.Rows(0)("RevisionID"), Guid))
@@ -255,7 +255,7 @@ Partial Public Class FrmArchiveRecord
     ''' MaterializeRevision returned for it.
     ''' </summary>
     Private Function ResolveRevision(
-                                    entry As VelratoArchiveEntry,
+                                    entry As SilaArchiveEntry,
                                     revision As Guid,
                                     rows As DataTable,
                                     ByRef recipe As String) As String
@@ -291,7 +291,7 @@ Partial Public Class FrmArchiveRecord
             ' ServiceID is Guid.Empty when no medical service is scoped.
             Dim reference = If(Me.centerReference,
                 New VelratoArchiveFileRef With {
-                    .Storage = CType(Me.archiveStore.StorageKind, VelratoArchiveStorageKind),
+                    .Storage = CType(Me.archiveStore.StorageKind, SilaArchiveStorageKind),
                     .DocumentID = Me.TempDocumentID,
                     .DocumentType = Me.TempDocumentType,
                     .SourceKey = Me.ArchiveSourceKey,
@@ -318,7 +318,7 @@ Partial Public Class FrmArchiveRecord
             AndAlso HasSavedRecordContext() AndAlso Not Me.IsDocumentDon AndAlso
             Not Me.serviceArchiveEnabled AndAlso
             Me.archiveStore.StorageKind <> 1 AndAlso
-            (Me.centerStore Is Nothing OrElse (Me.centerRights And VelratoArchiveFolderRights.Add) <> 0)
+            (Me.centerStore Is Nothing OrElse (Me.centerRights And SilaArchiveFolderRights.Add) <> 0)
         ' Write permission only affects Enabled, so a hidden button is never enabled.
         BtnPhoneUpload.Enabled = BtnPhoneUpload.Visible AndAlso write
     End Sub
@@ -351,7 +351,7 @@ Partial Public Class FrmArchiveRecord
     End Class
 
     Private Class PendingArchiveRevision
-        Public Entry As VelratoArchiveEntry
+        Public Entry As SilaArchiveEntry
         ''' <summary>
         ''' Each pending revision gets its own new Request id when it is created.
         ''' </summary>

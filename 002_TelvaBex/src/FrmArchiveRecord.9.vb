@@ -29,9 +29,9 @@ Partial Public Class FrmArchiveRecord
             DemandCenterExport()
             ' The dialog is shown and disposed inside the staging scope, so staging outlives every
             ' use of the copied files.
-            Using staging = New VelratoArchiveStaging()
+            Using staging = New SilaArchiveStaging()
                 Using centerDialog = New FrmWhatsAppCenter
-                    Dim files = New List(Of VelratoWhatsAppArchiveFile)
+                    Dim files = New List(Of SilaWhatsAppArchiveFile)
                     For Each entry In entries
                         Dim sourcePath = Await MaterializeAsync(entry)
                         ' A revision suffix is added only for a resolved revision, e.g. "scan.pdf"
@@ -44,7 +44,7 @@ Partial Public Class FrmArchiveRecord
                         ' Center keys leave out the document type and ID; "N" formats the GUID as
                         ' 32 digits without hyphens.
                         Dim key = If(centerStore Is Nothing, archiveStore.StorageKind.ToString & ":" & TempDocumentType.ToString & ":" & TempDocumentID.ToString & ":" & entry.IDNumber.ToString & ":" & entry.ResolvedRevision.ToString("N"), "center:" & archiveStore.StorageKind.ToString & ":" & entry.IDNumber.ToString & ":" & entry.ResolvedRevision.ToString("N"))
-                        files.Add(New VelratoWhatsAppArchiveFile(targetPath, kind, key))
+                        files.Add(New SilaWhatsAppArchiveFile(targetPath, kind, key))
                     Next
                     centerDialog.ApplyArchiveDraft(files, "مرفقات " & TempLblTitel & " — " & TempDocumentID.ToString)
                     centerDialog.ShowDialog(Me)
@@ -58,7 +58,7 @@ Partial Public Class FrmArchiveRecord
     End Sub
 
     Private Async Function PrepareReviewAsync() As Task
-        reviewStore = New VelratoArchiveReviewStore(archiveStore.ConnectionStringForReview, TempDocumentID, TempDocumentType, MedicalClinicalSql.UserNo(), If(serviceArchiveEnabled, scopedService.MedicalServiceID, Guid.Empty), AddressOf AuthorizeReview, archiveStore.StorageKind)
+        reviewStore = New SilaArchiveReviewStore(archiveStore.ConnectionStringForReview, TempDocumentID, TempDocumentType, MedicalClinicalSql.UserNo(), If(serviceArchiveEnabled, scopedService.MedicalServiceID, Guid.Empty), AddressOf AuthorizeReview, archiveStore.StorageKind)
         If centerStore IsNot Nothing AndAlso ArchiveSourceKey.Length > 0 Then reviewStore.ExplicitSourceKey = ArchiveSourceKey
         Try
             Await Task.Run(Sub() reviewStore.EnsureReadyAndMigrate())

@@ -81,10 +81,10 @@ Partial Public Class FrmArchiveRecord
 
     Private Async Function ChangeGroupsAsync(action As String, name As String,
                                              replacement As String,
-                                             chosen As List(Of VelratoArchiveEntry)) As Task
+                                             chosen As List(Of SilaArchiveEntry)) As Task
         If busy OrElse scanning Then Return
         ' A null list counts as empty, so Create and Delete can run without files.
-        If chosen Is Nothing Then chosen = New List(Of VelratoArchiveEntry)()
+        If chosen Is Nothing Then chosen = New List(Of SilaArchiveEntry)()
         Dim refresh = False
         Try
             EnsureContext(True)

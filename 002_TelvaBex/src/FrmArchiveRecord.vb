@@ -98,10 +98,10 @@ Partial Public Class FrmArchiveRecord
     Private serviceArchiveEnabled As Boolean
     Private scopedService As MedicalServiceContext
     Private serviceReadOnly As Boolean
-    Private archiveStore As VelratoArchiveStore
-    Private ReadOnly staging As New VelratoArchiveStaging
-    Private ReadOnly entries As New BindingList(Of VelratoArchiveEntry)
-    Private ReadOnly gridRows As New BindingList(Of VelratoArchiveRecordRow)
+    Private archiveStore As SilaArchiveStore
+    Private ReadOnly staging As New SilaArchiveStaging
+    Private ReadOnly entries As New BindingList(Of SilaArchiveEntry)
+    Private ReadOnly gridRows As New BindingList(Of SilaArchiveRecordRow)
     ''' <summary>
     ''' A one-slot semaphore, so only one preview load runs at a time.
     ''' </summary>
@@ -115,20 +115,20 @@ Partial Public Class FrmArchiveRecord
     Private allowClose As Boolean
     Private disposedArchive As Boolean
     Private bindingFiles As Boolean
-    Private currentEntry As VelratoArchiveEntry
+    Private currentEntry As SilaArchiveEntry
     Private previewFullscreen As Boolean
     Private filesVisibleBeforeFullscreen As Boolean = True
     Private twain As TwainDotNet.Twain
     Private ReadOnly typeIcons As New Dictionary(Of String, Image)(StringComparer.OrdinalIgnoreCase)
-    Private ReadOnly loadingThumbnails As New HashSet(Of VelratoArchiveRecordRow)
-    Private ReadOnly thumbnailCache As New Queue(Of VelratoArchiveRecordRow)
+    Private ReadOnly loadingThumbnails As New HashSet(Of SilaArchiveRecordRow)
+    Private ReadOnly thumbnailCache As New Queue(Of SilaArchiveRecordRow)
     ''' <summary>
     ''' One-slot gate; thumbnails are produced one at a time.
     ''' </summary>
     Private ReadOnly thumbnailGate As New SemaphoreSlim(1, 1)
     Private thumbnailGeneration As Integer
     Private dragStart As Point
-    Private dragEntries As List(Of VelratoArchiveEntry)
+    Private dragEntries As List(Of SilaArchiveEntry)
 
     Private components As System.ComponentModel.IContainer
     Friend WithEvents HeaderLabel As DevExpress.XtraEditors.LabelControl
@@ -191,7 +191,7 @@ Partial Public Class FrmArchiveRecord
     ''' <summary>
     ''' Starts with every right granted until the center reference narrows it.
     ''' </summary>
-    Private centerRights As VelratoArchiveFolderRights = VelratoArchiveFolderRights.All
+    Private centerRights As SilaArchiveFolderRights = SilaArchiveFolderRights.All
     Private groupNames As New List(Of String)
     ''' <summary>
     ''' Parent lookups match folder names exactly, case included, unlike typeIcons, which ignores
@@ -202,7 +202,7 @@ Partial Public Class FrmArchiveRecord
     Private updatingChips As Boolean
     Private groupsReady As Boolean
     Private ReadOnly moveMenuItems As New List(Of DevExpress.XtraBars.BarButtonItem)
-    Private reviewStore As VelratoArchiveReviewStore
+    Private reviewStore As SilaArchiveReviewStore
     Private reviewReady As Boolean
     ''' <summary>
     ''' Concurrent because revision choices may be written from more than one thread.
@@ -251,7 +251,7 @@ Partial Public Class FrmArchiveRecord
         FilesGrid.DataSource = gridRows
         ' Thumbnails load on demand as each tile is drawn; TryCast gives Nothing for a handle
         ' without a row.
-        AddHandler Tiles.CustomDrawItem, Sub(sender As Object, e As WinExplorerViewCustomDrawItemEventArgs) LoadThumbnail(TryCast(Tiles.GetRow(e.RowHandle), VelratoArchiveRecordRow))
+        AddHandler Tiles.CustomDrawItem, Sub(sender As Object, e As WinExplorerViewCustomDrawItemEventArgs) LoadThumbnail(TryCast(Tiles.GetRow(e.RowHandle), SilaArchiveRecordRow))
         AddHandler Tiles.FocusedRowChanged, AddressOf SelectFocusedTile
         AddHandler FileView.FocusedRowChanged, AddressOf SelectFocusedFileRow
         AddHandler FilesGrid.DoubleClick, AddressOf OpenFocusedFile

@@ -12,7 +12,7 @@ Public Class FrmAttachmentPreview
     Private hosted As Form
 
     ''' <summary>Temp-file lifetime for AttachFile; released on close.</summary>
-    Private fileStaging As VelratoArchiveStaging
+    Private fileStaging As SilaArchiveStaging
 
     Public Sub New()
         InitializeComponent()
@@ -57,9 +57,9 @@ Public Class FrmAttachmentPreview
 
         ' The file is read with View rights before anything is built, so a failure here leaves no
         ' staging to release.
-        Dim info As VelratoArchiveFileRef = store.ReadFile(reference, VelratoArchiveFolderRights.View)
+        Dim info As VelratoArchiveFileRef = store.ReadFile(reference, SilaArchiveFolderRights.View)
         Dim viewer As New UcArchivePreview With {.CommandSet = ArchivePreviewCommands.ViewOnly}
-        fileStaging = New VelratoArchiveStaging()
+        fileStaging = New SilaArchiveStaging()
         Attach(viewer, title)
 
         ' A blank stored name falls back to the name on the reference.

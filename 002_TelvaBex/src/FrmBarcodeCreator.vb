@@ -70,7 +70,7 @@ Partial Public Class FrmBarcodeCreator
     Private IsSlahiaForm = False
     Private KmiaFeild As String = ""
     Private SarFeild As String = ""
-    Private _hozmaPackage As VelratoHozmaPrintPackage
+    Private _hozmaPackage As SilaHozmaPrintPackage
 
     ''' <summary>
     ''' InitializeComponent must run first. Every WithEvents control field stays Nothing until it

@@ -427,8 +427,8 @@ Public Class FrmBranch
         End Try
     End Sub
 
-    Private Function BuildPrintFrame() As SilaReportFrameInfo
-        Dim frame As New SilaReportFrameInfo() With {
+    Private Function BuildPrintFrame() As VelratoReportFrameInfo
+        Dim frame As New VelratoReportFrameInfo() With {
             .Title = "الفروع",
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

@@ -216,7 +216,7 @@ Public Class FrmBranchMigrate
             Throw New ArgumentException("تاريخ النهاية قبل تاريخ البداية.")
         End If
 
-        Dim preview As SilaBranchMigrationPreview = SilaBranchReportsService.PreviewMigration(Cs(), map, PeriodFrom(), PeriodTo())
+        Dim preview As VelratoBranchMigrationPreview = SilaBranchReportsService.PreviewMigration(Cs(), map, PeriodFrom(), PeriodTo())
         PreviewGrid.DataSource = preview.ByBranch
         ' Key and row count are stored only after a preview succeeds, and they are what
         ' `ExecuteClick` compares against.
@@ -264,7 +264,7 @@ Public Class FrmBranchMigrate
             ' Refresh paints the status text now, because the migration call blocks the UI thread
             ' until it returns.
             StatusLabel.Refresh()
-            Dim result As SilaBranchMigrationResult = SilaBranchReportsService.ExecuteMigration(Cs(), map, PeriodFrom(), PeriodTo(), MedicalClinicalSql.UserNo(), "")
+            Dim result As VelratoBranchMigrationResult = SilaBranchReportsService.ExecuteMigration(Cs(), map, PeriodFrom(), PeriodTo(), MedicalClinicalSql.UserNo(), "")
             SilaBranchScope.Invalidate()
             TelvaBexModule.SetUserHistory(0, result.RunID, "نسخ الفرع من مراكز التكلفة", "نسخ الفرع على [ " & result.RowsAffected & " ] صفًا، العملية [ " & result.RunID & " ]،" & " النسخة الاحتياطية [ " & result.BackupPath & " ] عند الساعة: " & Now & " ")
 

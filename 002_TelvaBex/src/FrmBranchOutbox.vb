@@ -23,8 +23,8 @@ Public Class FrmBranchOutbox
     Friend Property RejudgeOverride As Func(Of SilaBranchHeldRow, Task(Of Integer))
     Friend Property ConfirmReleaseOverride As Func(Of SilaBranchHeldRow, Boolean)
     Friend Property OpenDocumentOverride As Action(Of SilaBranchHeldRow)
-    Friend Property RefreshNowOverride As Func(Of Task(Of SilaBranchRemoteCopyResult))
-    Friend Property SyncOverride As Func(Of Task(Of SilaBranchSyncResult))
+    Friend Property RefreshNowOverride As Func(Of Task(Of VelratoBranchRemoteCopyResult))
+    Friend Property SyncOverride As Func(Of Task(Of VelratoBranchSyncResult))
     Friend Property ModeReadOverride As Func(Of Boolean)
     Friend Property ModeWriteOverride As Func(Of Boolean, Boolean)
 
@@ -188,7 +188,7 @@ Public Class FrmBranchOutbox
     ''' </summary>
     Private Sub SyncButton_Click(sender As Object, e As EventArgs) Handles SyncButton.Click
         If _busy Then Return
-        Dim work As Task(Of SilaBranchSyncResult)
+        Dim work As Task(Of VelratoBranchSyncResult)
         If SyncOverride IsNot Nothing Then
             work = SyncOverride.Invoke()
         Else
@@ -211,7 +211,7 @@ Public Class FrmBranchOutbox
                           End Sub)
     End Sub
 
-    Private Sub SyncDone(task As Task(Of SilaBranchSyncResult))
+    Private Sub SyncDone(task As Task(Of VelratoBranchSyncResult))
         RelaxBusy()
         ' Result is read only after the faulted, canceled and Nothing checks, since reading it on
         ' a faulted or canceled task throws.
@@ -808,7 +808,7 @@ Public Class FrmBranchOutbox
     ''' </summary>
     Private Sub RefreshNowButton_Click(sender As Object, e As EventArgs) Handles RefreshNowButton.Click
         If _busy Then Return
-        Dim work As Task(Of SilaBranchRemoteCopyResult)
+        Dim work As Task(Of VelratoBranchRemoteCopyResult)
         If RefreshNowOverride IsNot Nothing Then
             work = RefreshNowOverride.Invoke()
         Else
@@ -825,7 +825,7 @@ Public Class FrmBranchOutbox
                           End Sub)
     End Sub
 
-    Private Sub RefreshNowDone(task As Task(Of SilaBranchRemoteCopyResult))
+    Private Sub RefreshNowDone(task As Task(Of VelratoBranchRemoteCopyResult))
         RelaxBusy()
         If task.IsFaulted OrElse task.IsCanceled OrElse task.Result Is Nothing Then
             StatusLine.Text = "لم يكتمل تحديث النسخة المحلية، وبقيت بيانات الفرع كما كانت. تُعاد المحاولة تلقائيًا."

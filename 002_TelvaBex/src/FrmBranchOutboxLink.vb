@@ -9,7 +9,7 @@ Public Class FrmBranchOutboxLink
 
     Private Sub FrmBranchOutboxLink_Load(sender As Object, e As EventArgs) Handles Me.Load
 
-        Dim _existing As VelratoBranchCompanyLinkData = Nothing
+        Dim _existing As SilaBranchCompanyLinkData = Nothing
         If VelratoBranchOutboxUpload.TryReadLink(StoreFolder, _existing) Then
 
             ServerEdit.Text = _existing.Server
@@ -29,7 +29,7 @@ Public Class FrmBranchOutboxLink
     Private Sub SaveButton_Click(sender As Object, e As EventArgs) Handles SaveButton.Click
 
         ' The password is not trimmed, so any surrounding spaces stay part of it.
-        Dim _data As New VelratoBranchCompanyLinkData With {
+        Dim _data As New SilaBranchCompanyLinkData With {
             .Server = ServerEdit.Text.Trim(),
             .Database = DatabaseEdit.Text.Trim(),
             .LoginName = LoginEdit.Text.Trim(),
@@ -66,7 +66,7 @@ Public Class FrmBranchOutboxLink
 
         If _testing Then Exit Sub
 
-        Dim _data As New VelratoBranchCompanyLinkData With {
+        Dim _data As New SilaBranchCompanyLinkData With {
             .Server = ServerEdit.Text.Trim(),
             .Database = DatabaseEdit.Text.Trim(),
             .LoginName = LoginEdit.Text.Trim(),

@@ -177,8 +177,8 @@ Public Class FrmBranchReports
         End Try
     End Sub
 
-    Private Function BuildPrintFrame() As SilaReportFrameInfo
-        Dim frame As New SilaReportFrameInfo With {.Title = Tabs.SelectedTabPage.Text, .PrintedBy = Convert.ToString(TelvaBexModule.UserCaption), .PrintedAt = Now}
+    Private Function BuildPrintFrame() As VelratoReportFrameInfo
+        Dim frame As New VelratoReportFrameInfo With {.Title = Tabs.SelectedTabPage.Text, .PrintedBy = Convert.ToString(TelvaBexModule.UserCaption), .PrintedAt = Now}
         If ReconcileSelected() Then
             ' An empty end date prints as today, matching the status text.
             frame.AddFilter("الأرصدة حتى", If(PeriodTo().HasValue, PeriodTo().Value, Date.Today).ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture))

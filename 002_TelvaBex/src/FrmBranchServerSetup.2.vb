@@ -46,7 +46,7 @@ Partial Public Class FrmBranchServerSetup
     ''' Only code in the same assembly can set these Friend members, and each stays Nothing until
     ''' something assigns it.
     ''' </summary>
-    Friend Property ElevatedRunner As IVelratoBranchElevatedRunner
+    Friend Property ElevatedRunner As ISilaBranchElevatedRunner
     Friend Property TestTargetDatabase As String
     Friend Property TestRegistryDatabase As String
     Friend Property TestWorkFolder As String

@@ -7,26 +7,26 @@ Partial Public Class FrmBranchServerSetup
     Friend Property MainDeviceReleaser As Func(Of Boolean)
     Friend Property ServiceIdentityGranter As Func(Of String, Boolean)
     Friend Property ServiceReconfigurer As Func(Of Integer)
-    Friend Property CompanyLinkAdopter As Func(Of String, VelratoBranchCompanyLinkResult)
+    Friend Property CompanyLinkAdopter As Func(Of String, SilaBranchCompanyLinkResult)
     Friend Property CompanyConnectionReader As Func(Of String)
-    Friend Property ExistingCopyVerdict As VelratoBranchBinding.Verdict
+    Friend Property ExistingCopyVerdict As SilaBranchBinding.Verdict
     Friend Property OpenCompanyReader As Func(Of String)
     Friend Property SessionBranchReader As Func(Of Long)
-    Friend Property RemoteCopyRunner As Func(Of String, VelratoBranchLocalProfile, IProgress(Of String), System.Threading.CancellationToken, VelratoBranchRemoteCopyResult)
+    Friend Property RemoteCopyRunner As Func(Of String, SilaBranchLocalProfile, IProgress(Of String), System.Threading.CancellationToken, VelratoBranchRemoteCopyResult)
     Friend Property CloudCompanyCheck As Func(Of Boolean)
     Friend Property CloudDeviceRegistrar As Func(Of String, Long, System.Threading.CancellationToken, VelratoBranchCloudDeviceData)
     Friend Property CloudDeviceRemover As Func(Of String, Boolean)
-    Friend Property ProfileLoader As Func(Of String, VelratoBranchLocalProfile)
-    Friend Property ProfileSaver As Action(Of VelratoBranchLocalProfile, String)
+    Friend Property ProfileLoader As Func(Of String, SilaBranchLocalProfile)
+    Friend Property ProfileSaver As Action(Of SilaBranchLocalProfile, String)
     Friend Property ProfileRemover As Action(Of String)
     Friend Property ModeWriter As Func(Of String, Boolean, Boolean)
     Friend Property RegistryWriter As Action(Of String, VelratoBranchLocalCopyEntry)
     Friend Property RegistryRemover As Func(Of String, Integer, Integer)
 
-    Friend Property LastResult As VelratoBranchSeedResult
+    Friend Property LastResult As SilaBranchSeedResult
     Friend Property LastRemote As VelratoBranchRemoteCopyResult
     Friend Property LastServiceIdentityGranted As Boolean
-    Friend Property LastLinkResult As VelratoBranchCompanyLinkResult
+    Friend Property LastLinkResult As SilaBranchCompanyLinkResult
     Friend Property LastEntry As VelratoBranchLocalCopyEntry
 
     Friend ReadOnly Property Finished As Boolean

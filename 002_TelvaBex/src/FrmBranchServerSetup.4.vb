@@ -123,8 +123,8 @@ Partial Public Class FrmBranchServerSetup
     ''' <summary>
     ''' خيارات إعادة التهيئة لجهاز الفرع.
     ''' </summary>
-    Private Function ResetOptions(ByVal companyDatabase As String) As SilaBranchResetOptions
-        Dim options As New SilaBranchResetOptions() With {
+    Private Function ResetOptions(ByVal companyDatabase As String) As VelratoBranchResetOptions
+        Dim options As New VelratoBranchResetOptions() With {
             .CompanyDatabase = companyDatabase,
             .BackupFolder = SilaBranchReset.DefaultBackupFolder()
         }
@@ -156,12 +156,12 @@ Partial Public Class FrmBranchServerSetup
 
     Private Function ReconfigureService() As Integer
         ' When QueryState returns 0, nothing is run and no elevation prompt appears.
-        If SilaServiceInstaller.QueryState() = 0 Then Return 0
-        Return SilaServiceInstaller.RunElevated("--configure-service", Me, "")
+        If VelratoServiceInstaller.QueryState() = 0 Then Return 0
+        Return VelratoServiceInstaller.RunElevated("--configure-service", Me, "")
     End Function
 
     Private Function InstallMainDeviceService(ByVal onlyIfMissing As Boolean) As Integer
-        Dim isFirstInstall = ServiceStateReader.Invoke() = SilaServiceInstaller.ServiceState.NotInstalled
+        Dim isFirstInstall = ServiceStateReader.Invoke() = VelratoServiceInstaller.ServiceState.NotInstalled
         ' With onlyIfMissing, an installed service is left untouched.
         If onlyIfMissing AndAlso Not isFirstInstall Then Return 0
         Dim flag = String.Empty
@@ -182,7 +182,7 @@ Partial Public Class FrmBranchServerSetup
     End Function
 
     Private Function RunServiceElevated(ByVal flag As String, ByVal extra As String) As Integer
-        Return SilaServiceInstaller.RunElevated(flag, Me, extra)
+        Return VelratoServiceInstaller.RunElevated(flag, Me, extra)
     End Function
 
     Private Shared Sub KeepMainDeviceMark()

@@ -23,7 +23,7 @@ Partial Public Class FrmBranchServerSetup
         End If
 
         Dim company = CompanyDatabaseName()
-        Dim profile As VelratoBranchLocalProfile = Nothing
+        Dim profile As SilaBranchLocalProfile = Nothing
         Try
             profile = ProfileLoader.Invoke(company)
         Catch
@@ -107,7 +107,7 @@ Partial Public Class FrmBranchServerSetup
             Exit Function
         End If
         Try
-            _profile = Await RunAsync(Of VelratoBranchLocalProfile)(Nothing, Function(report) ProfileLoader.Invoke(company))
+            _profile = Await RunAsync(Of SilaBranchLocalProfile)(Nothing, Function(report) ProfileLoader.Invoke(company))
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             _profile = Nothing
         End Try

@@ -54,7 +54,7 @@ Partial Public Class FrmBranchServerSetup
         If online Then
             ' Reads the branch copy already on this device; a failure here leaves the
             ' answer above in place.
-            Dim existingRow As SilaBranchServerRow = Nothing
+            Dim existingRow As VelratoBranchServerRow = Nothing
             Dim ranExisting As Boolean = False
             Dim existingServer = _checkedServer
             Dim localDatabase = LocalDatabaseName()
@@ -75,7 +75,7 @@ Partial Public Class FrmBranchServerSetup
             End If
             Dim verdict As SilaBranchBinding.Verdict = SilaBranchBinding.Verdict.Unknown
             Try
-                existingRow = Await RunAsync(Of SilaBranchServerRow)(Nothing,
+                existingRow = Await RunAsync(Of VelratoBranchServerRow)(Nothing,
                                              Function(refresh As Action(Of String))
                                                  Return SilaBranchServerCopy.Prepare(
                                                      verdict, existingServer, DatabaseName,

@@ -58,7 +58,7 @@ Partial Public Class FrmBranchServerSetup
                 Say("لم يتغير شيء.") : Return
             End If
             Dim oldReset = ResetOptions(companyDatabase)
-            Dim reset = Await RunAsync(Of SilaBranchResetResult)("تُحفظ النسخة القديمة ثم تُزال…", Function(say) SilaBranchServerMachine.Reset(oldReset, say))
+            Dim reset = Await RunAsync(Of VelratoBranchResetResult)("تُحفظ النسخة القديمة ثم تُزال…", Function(say) SilaBranchServerMachine.Reset(oldReset, say))
             ' The profile is dropped right after the reset, so it stays cleared even if the unlink
             ' below fails.
             _profile = Nothing
@@ -135,10 +135,10 @@ Partial Public Class FrmBranchServerSetup
                 End If
             Else
                 ' No file given: the branch's first copy is fetched from the company.
-                Dim copy As SilaBranchRemoteCopyResult
+                Dim copy As VelratoBranchRemoteCopyResult
                 Dim status As String
 
-                copy = Await RunAsync(Of SilaBranchRemoteCopyResult)("تُجلب النسخة الأولى من الشركة…",
+                copy = Await RunAsync(Of VelratoBranchRemoteCopyResult)("تُجلب النسخة الأولى من الشركة…",
                     Function(say) SilaBranchSeedService.FetchCopy(cloudServer, companyDatabase, branch.Id, branch.Text, machine.Database, say))
                 LastRemote = copy
                 ' A missing status counts as a failure, since only "done" passes.
@@ -188,7 +188,7 @@ Partial Public Class FrmBranchServerSetup
             ' read. Otherwise the profile keeps its default.
             If jg IsNot Nothing AndAlso jg.Verdict <> SilaBranchBinding.Verdict.Other AndAlso jg.CopyMark.HasValue Then machine.CompanyMark = jg.CopyMark.Value
             ' The entry of this machine's local copy, filled in like an ordinary machine entry.
-            Dim berg = New SilaBranchLocalCopyEntry With {.BranchID = CInt(branch.Id), .ServerName = localInstancePath, .DatabaseName = machine.Database,
+            Dim berg = New VelratoBranchLocalCopyEntry With {.BranchID = CInt(branch.Id), .ServerName = localInstancePath, .DatabaseName = machine.Database,
                 .MachineName = Environment.MachineName, .LoginName = machineLogin,
                 .LoginSecret = machinePassword, .LastRefreshUtc = referenceDate,
                 .ProgramVersion = ProgramVersion(), .MachineKey = SilaOfflineDesk.MachineHash()}

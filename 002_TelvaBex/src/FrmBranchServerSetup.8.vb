@@ -100,7 +100,7 @@ Partial Public Class FrmBranchServerSetup
         End If
         Dim opts = ResetOptions(db)
 
-        Dim plan = Await RunAsync(Of List(Of SilaBranchResetItem))("يُفحص ما على هذا الجهاز…",
+        Dim plan = Await RunAsync(Of List(Of VelratoBranchResetItem))("يُفحص ما على هذا الجهاز…",
             Function(report)
                 Return SilaBranchReset.PlanItems(opts)
             End Function)
@@ -116,7 +116,7 @@ Partial Public Class FrmBranchServerSetup
             Return
         End If
 
-        Dim result = Await RunAsync(Of SilaBranchResetResult)("يُنظَّف هذا الجهاز…",
+        Dim result = Await RunAsync(Of VelratoBranchResetResult)("يُنظَّف هذا الجهاز…",
             Function(report)
                 Return SilaBranchReset.Apply(opts, report)
             End Function)

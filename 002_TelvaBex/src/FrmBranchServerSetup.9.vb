@@ -3,7 +3,7 @@ Partial Public Class FrmBranchServerSetup
 
     Partial Friend NotInheritable Class fba
         Public ateg As SilaBranchLocalProfile
-        Public atek As SilaBranchLocalCopyEntry
+        Public atek As VelratoBranchLocalCopyEntry
         Public atel As Func(Of String, SilaBranchCompanyLinkResult)
         Public atem As String
         Public aten As FrmBranchServerSetup.fay
@@ -44,7 +44,7 @@ Partial Public Class FrmBranchServerSetup
 
         Friend Function atfb(report As Action(Of String)) As Tuple(Of Boolean, String)
             Try
-                Dim safety As SilaBranchRefreshSafety = SilaBranchSeedService.ReadRefreshSafety(atet.ConnectionString(15))
+                Dim safety As VelratoBranchRefreshSafety = SilaBranchSeedService.ReadRefreshSafety(atet.ConnectionString(15))
                 Return Tuple.Create(safety.Safe, If(safety.Sentence, String.Empty))
             Catch exSql As SqlClient.SqlException When exSql.Number = 4060
                 Return Tuple.Create(True, String.Empty)
@@ -81,13 +81,13 @@ Partial Public Class FrmBranchServerSetup
     End Class
 
     Friend NotInheritable Class fbc
-        Public atff As SilaBranchResetOptions
+        Public atff As VelratoBranchResetOptions
 
-        Friend Function atfg(report As Action(Of String)) As List(Of SilaBranchResetItem)
+        Friend Function atfg(report As Action(Of String)) As List(Of VelratoBranchResetItem)
             Return SilaBranchReset.Inventory(atff)
         End Function
 
-        Friend Function atfh(report As Action(Of String)) As SilaBranchResetResult
+        Friend Function atfh(report As Action(Of String)) As VelratoBranchResetResult
             Return SilaBranchReset.Apply(atff, report)
         End Function
     End Class

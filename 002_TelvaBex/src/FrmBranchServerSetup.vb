@@ -71,13 +71,13 @@ Partial Public Class FrmBranchServerSetup
     Private _hold As Integer
     Private _runId As Integer
 
-    Private _report As SilaBranchMachineReport
+    Private _report As VelratoBranchMachineReport
     ''' <summary>
     ''' Nullable, so it has a third state, Nothing, distinct from both True and False.
     ''' </summary>
     Private _serverSeeded As Boolean?
 
-    Private _existingRow As SilaBranchServerRow
+    Private _existingRow As VelratoBranchServerRow
 
     Private _online As Boolean
     Private _onBranchDatabase As Boolean
@@ -117,7 +117,7 @@ Partial Public Class FrmBranchServerSetup
     ''' AddressOf an instance method binds the delegate to this form instance.
     ''' </summary>
     Friend Property MainDeviceInstaller As Func(Of Boolean, Integer) = AddressOf InstallMainDeviceService
-    Friend Property ServiceStateReader As Func(Of SilaServiceInstaller.ServiceState) = AddressOf SilaServiceInstaller.QueryState
+    Friend Property ServiceStateReader As Func(Of VelratoServiceInstaller.ServiceState) = AddressOf VelratoServiceInstaller.QueryState
     Friend Property ServiceElevatedRunner As Func(Of String, String, Integer) = AddressOf RunServiceElevated
     ''' <summary>
     ''' The setting is read each time the delegate runs, not once when the form is built.
@@ -136,7 +136,7 @@ Partial Public Class FrmBranchServerSetup
     Friend Property ExistingCopyVerdict As SilaBranchBinding.Verdict = SilaBranchBinding.Verdict.Unknown
     Friend Property OpenCompanyReader As Func(Of String) = AddressOf ReadOpenCompany
     Friend Property SessionBranchReader As Func(Of Long) = AddressOf ReadSessionBranch
-    Friend Property RemoteCopyRunner As Func(Of String, SilaBranchLocalProfile, IProgress(Of String), System.Threading.CancellationToken, SilaBranchRemoteCopyResult) = AddressOf SilaBranchRemoteCopy.PullAndRefresh
+    Friend Property RemoteCopyRunner As Func(Of String, SilaBranchLocalProfile, IProgress(Of String), System.Threading.CancellationToken, VelratoBranchRemoteCopyResult) = AddressOf SilaBranchRemoteCopy.PullAndRefresh
     ''' <summary>
     ''' Cloud state is read when invoked, so each check sees the current value.
     ''' </summary>
@@ -145,13 +145,13 @@ Partial Public Class FrmBranchServerSetup
     ''' A lambda rather than AddressOf, so SilaBranchRemoteCopy.CloudDeviceRegistrar is read on
     ''' every call and a later reassignment of it is still picked up.
     ''' </summary>
-    Friend Property CloudDeviceRegistrar As Func(Of String, Long, System.Threading.CancellationToken, SilaBranchCloudDeviceData) = Function(database, branchId, token) SilaBranchRemoteCopy.CloudDeviceRegistrar.Invoke(database, branchId, token)
+    Friend Property CloudDeviceRegistrar As Func(Of String, Long, System.Threading.CancellationToken, VelratoBranchCloudDeviceData) = Function(database, branchId, token) SilaBranchRemoteCopy.CloudDeviceRegistrar.Invoke(database, branchId, token)
     Friend Property CloudDeviceRemover As Func(Of String, Boolean) = AddressOf SilaBranchRemoteCopy.RemoveCloudDevice
     Friend Property ProfileLoader As Func(Of String, SilaBranchLocalProfile) = AddressOf SilaBranchProfileStore.TryLoad
     Friend Property ProfileSaver As Action(Of SilaBranchLocalProfile, String) = AddressOf SilaBranchProfileStore.Save
     Friend Property ProfileRemover As Action(Of String) = AddressOf SilaBranchProfileStore.Remove
     Friend Property ModeWriter As Func(Of String, Boolean, Boolean) = AddressOf SilaBranchProfileStore.SetAlwaysLocal
-    Friend Property RegistryWriter As Action(Of String, SilaBranchLocalCopyEntry) = AddressOf SilaBranchLocalCopyRegistry.Register
+    Friend Property RegistryWriter As Action(Of String, VelratoBranchLocalCopyEntry) = AddressOf SilaBranchLocalCopyRegistry.Register
     Friend Property RegistryRemover As Func(Of String, Integer, Integer) = AddressOf SilaBranchLocalCopyRegistry.Unregister
 
     Private _modeSaving As Boolean

@@ -234,7 +234,7 @@ Partial Public Class FrmBranchSetupWizard
             text.AppendLine("  • " & book.Name &
                             If(book.Prefix.Trim() = "", "",
                                "  ← أول رقم " &
-                               SilaDocumentNumbering.FormatNumber(book.Prefix, 5,
+                               VelratoDocumentNumbering.FormatNumber(book.Prefix, 5,
                                                                   False, DateTime.Today.Year, 1)) &
                             If(book.AllowsCategories AndAlso catCount > 0,
                                "  ← " & catCount.ToString(CultureInfo.InvariantCulture) & " فئة أصناف", ""))
@@ -282,7 +282,7 @@ Partial Public Class FrmBranchSetupWizard
                 Return "اكتب اسمًا لدفتر «" & book.TypeName & "»."
             End If
             ' An empty string from ValidatePrefix means the prefix is accepted.
-            Dim prefixProblem As String = SilaDocumentNumbering.ValidatePrefix(book.Prefix)
+            Dim prefixProblem As String = VelratoDocumentNumbering.ValidatePrefix(book.Prefix)
             If prefixProblem <> "" Then Return book.Name & ": " & prefixProblem
         Next
 

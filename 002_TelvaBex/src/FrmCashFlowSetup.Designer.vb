@@ -37,7 +37,7 @@ Partial Class FrmCashFlowSetup
         Me.ActivityName = New DevExpress.XtraEditors.ComboBoxEdit()
         Me.SelectedTreeID = New DevExpress.XtraEditors.TextEdit()
         Me.PanelButtons = New DevExpress.XtraEditors.PanelControl()
-        Me.SaveStatus = New VelratoSaveStatusBar()
+        Me.SaveStatus = New SilaSaveStatusBar()
         Me.BtnSeed = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnClear = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnSave = New DevExpress.XtraEditors.SimpleButton()
@@ -344,5 +344,5 @@ Partial Class FrmCashFlowSetup
     Friend WithEvents BtnSeed As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents BtnClear As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents BtnSave As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
 End Class

@@ -1,6 +1,6 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Class FrmChartOfAccounts
-    Inherits SilaAccountEditorForm
+    Inherits VelratoAccountEditorForm
 
     Protected Overrides Sub Dispose(disposing As Boolean)
         Try

@@ -1,5 +1,5 @@
 Friend NotInheritable Class FrmChartOfAccounts
-    Inherits SilaAccountEditorForm
+    Inherits VelratoAccountEditorForm
 
     ''' <summary>
     ''' Stays False until OnLoad. Before then ChartColumnsChanged returns early, and the amounts and
@@ -41,10 +41,10 @@ Friend NotInheritable Class FrmChartOfAccounts
         AddHandler TreeList1.ColumnPositionChanged, AddressOf ChartColumnsChanged
         ' The handler is removed on Disposed so a later layout restore does not reach this form
         ' after it is gone.
-        AddHandler SilaScreenLayoutService.LayoutRestored, AddressOf ChartLayoutRestored
+        AddHandler VelratoScreenLayoutService.LayoutRestored, AddressOf ChartLayoutRestored
         AddHandler Me.Disposed, _
             Sub(sender As Object, e As EventArgs)
-                RemoveHandler SilaScreenLayoutService.LayoutRestored, _
+                RemoveHandler VelratoScreenLayoutService.LayoutRestored, _
                     AddressOf ChartLayoutRestored
             End Sub
     End Sub

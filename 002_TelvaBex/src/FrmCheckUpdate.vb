@@ -7,7 +7,7 @@ Public Class FrmCheckUpdate
     Private Class UpdateCheckResult
         Public Property IsUpdateAvailable As Boolean
         Public Property AvailableVersion As Version
-        Public Property Offer As VelratoClientUpdateOffer
+        Public Property Offer As SilaClientUpdateOffer
         Public Property ErrorMessage As String
     End Class
 
@@ -27,7 +27,7 @@ Public Class FrmCheckUpdate
             ' Team administrators of this product are checked first. They read the public channel
             ' and never reach the licence preparation step below.
             If VelratoUpdateProductPolicy.IsVelratoProduct() AndAlso VelratoClientUpdateChecker.IsVelratoTeamAdministrator() Then
-                Dim versionContent As VelratoClientUpdateOffer = VelratoClientUpdateChecker.CheckPublicChannel()
+                Dim versionContent As SilaClientUpdateOffer = VelratoClientUpdateChecker.CheckPublicChannel()
                 If versionContent Is Nothing Then
                     result.ErrorMessage = "تعذر قراءة قناة التحديث. تحقق من الاتصال ثم أعد المحاولة."
                 ElseIf versionContent.IsOffer Then
@@ -52,7 +52,7 @@ Public Class FrmCheckUpdate
                     Return
                 End If
 
-                Dim versionContent As VelratoClientUpdateOffer = VelratoClientUpdateChecker.CheckNow()
+                Dim versionContent As SilaClientUpdateOffer = VelratoClientUpdateChecker.CheckNow()
                 If versionContent Is Nothing Then
                     result.ErrorMessage = "تعذر الاتصال بمركز التحديث. تحقق من الاتصال ثم أعد المحاولة."
                 ElseIf versionContent.ResultCode = "NOT_ELIGIBLE" Then

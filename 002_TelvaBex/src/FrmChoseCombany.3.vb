@@ -441,7 +441,7 @@ Partial Public Class FrmChoseCombany
     End Sub
 
     Public Sub show_company(Optional silent As Boolean = False)
-        Dim loadResult As VelratoCompanyRegistryLoadResult
+        Dim loadResult As SilaCompanyRegistryLoadResult
 
         ' Online, the list comes from the cloud. Offline, it is read from the local COMPANY table,
         ' and the failure classifier decides which branch below runs.
@@ -460,7 +460,7 @@ Partial Public Class FrmChoseCombany
         ApplyCompanyRegistryLoadResult(loadResult, silent)
     End Sub
 
-    Private Sub ApplyCompanyRegistryLoadResult(loadResult As VelratoCompanyRegistryLoadResult, silent As Boolean)
+    Private Sub ApplyCompanyRegistryLoadResult(loadResult As SilaCompanyRegistryLoadResult, silent As Boolean)
         If loadResult.IsSuccess Then
             GridControl1.DataSource = loadResult.Companies
             GridControl1.Select()
@@ -472,14 +472,14 @@ Partial Public Class FrmChoseCombany
                 ResidentStartupStatus.Text.StartsWith("قاعدة سجل الأنشطة موجودة", StringComparison.Ordinal)) Then
                 ResidentStartupStatus.Text = "اختر شركة افتراضية للتشغيل التلقائي على هذا الجهاز"
             End If
-        ElseIf loadResult.FailureKind = VelratoCompanyRegistryLoadFailureKind.RegistryAbsent Then
+        ElseIf loadResult.FailureKind = SilaCompanyRegistryLoadFailureKind.RegistryAbsent Then
             CancelResidentAutomaticSelection()
             ' An empty table with the same two columns keeps the grid bound the same way as a
             ' loaded list.
             GridControl1.DataSource = CreateEmptyCompanyTable()
             GridControl1.Select()
             ResidentStartupStatus.Text = loadResult.ArabicMessage
-        ElseIf loadResult.FailureKind = VelratoCompanyRegistryLoadFailureKind.RegistryTableMissing Then
+        ElseIf loadResult.FailureKind = SilaCompanyRegistryLoadFailureKind.RegistryTableMissing Then
             CancelResidentAutomaticSelection()
             GridControl1.DataSource = CreateEmptyCompanyTable()
             GridControl1.Select()
@@ -515,7 +515,7 @@ Partial Public Class FrmChoseCombany
         SetSystemInfo()
     End Sub
 
-    Private Function WriteCompanyRegistryFailureLog(loadResult As VelratoCompanyRegistryLoadResult) As Integer
+    Private Function WriteCompanyRegistryFailureLog(loadResult As SilaCompanyRegistryLoadResult) As Integer
         Dim sqlNumber As Integer = 0
         Dim diagnostics As New StringBuilder()
         Dim current As Exception = If(loadResult Is Nothing, Nothing, loadResult.Failure)
@@ -613,7 +613,7 @@ Partial Public Class FrmChoseCombany
         Return dt
     End Function
 
-    Private Function ClassifyCompanyRegistryFailure(failure As Exception) As VelratoCompanyRegistryLoadFailureKind
+    Private Function ClassifyCompanyRegistryFailure(failure As Exception) As SilaCompanyRegistryLoadFailureKind
         Dim current = failure
         ' Walks the InnerException chain. The first SqlException found decides the kind, and a
         ' chain with no SqlException is General.
@@ -625,12 +625,12 @@ Partial Public Class FrmChoseCombany
                 ' exist. Otherwise the number goes to the general classifier, so a login or
                 ' permission problem is not shown as a missing registry.
                 If sqlException.Number = 4060 AndAlso Me.IsCompanyRegistryConfirmedAbsent() Then
-                    Return VelratoCompanyRegistryLoadFailureKind.RegistryAbsent
+                    Return SilaCompanyRegistryLoadFailureKind.RegistryAbsent
                 End If
                 ' Error 208 (invalid object name) counts as a missing COMPANY table only when the
                 ' registry database is confirmed present.
                 If sqlException.Number = 208 AndAlso Me.IsCompanyRegistryConfirmedPresent() Then
-                    Return VelratoCompanyRegistryLoadFailureKind.RegistryTableMissing
+                    Return SilaCompanyRegistryLoadFailureKind.RegistryTableMissing
                 End If
                 Return VelratoCompanyRegistryLoadCoordinator.ClassifySqlFailure(sqlException.Number, sqlException.Message)
             End If
@@ -638,7 +638,7 @@ Partial Public Class FrmChoseCombany
             current = current.InnerException
         End While
 
-        Return VelratoCompanyRegistryLoadFailureKind.General
+        Return SilaCompanyRegistryLoadFailureKind.General
     End Function
 
     Private Function CreateEmptyCompanyTable() As DataTable

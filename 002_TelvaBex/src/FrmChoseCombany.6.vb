@@ -27,7 +27,7 @@ Partial Public Class FrmChoseCombany
             End If
             Dim savedDatabase = VelratoResidentDeviceSettings.ReadDefault(
                 My.Settings.server_name, My.Settings.Company_db)
-            selectedDatabase = VelratoResidentStartupPolicy.ResolveDefault(table, savedDatabase)
+            selectedDatabase = SilaResidentStartupPolicy.ResolveDefault(table, savedDatabase)
             ' An empty result means there is no single confirmed default. Automatic selection is
             ' cancelled rather than retried.
             If selectedDatabase.Length = 0 Then

@@ -10,7 +10,7 @@ Partial Public Class FrmChoseCombany
     ''' Evaluated once per process when the type is first used. The start-up switch is matched
     ''' without regard to case.
     ''' </summary>
-    Private Shared ReadOnly ResidentStartup As New VelratoResidentStartupPolicy(
+    Private Shared ReadOnly ResidentStartup As New SilaResidentStartupPolicy(
         My.Settings.IsMainServer,
         Environment.GetCommandLineArgs().Any(Function(value) String.Equals(value, "--main-server-startup", StringComparison.OrdinalIgnoreCase)),
         Date.UtcNow)
@@ -177,7 +177,7 @@ Partial Public Class FrmChoseCombany
 
         End If
 
-        Dim focusedCompany As VelratoCloudCompany = FocusedCloudCompany()
+        Dim focusedCompany As SilaCloudCompany = FocusedCloudCompany()
         ResidentStartupStatus.Text = "اختر شركة لعرض حالة اشتراكها"
 
         ' With no focused company, or no feature data outside scoped device access, the status
@@ -206,7 +206,7 @@ Partial Public Class FrmChoseCombany
 
         End If
 
-        Dim company As VelratoCloudCompany = FocusedCloudCompany()
+        Dim company As SilaCloudCompany = FocusedCloudCompany()
 
         If company Is Nothing Then
 
@@ -230,7 +230,7 @@ Partial Public Class FrmChoseCombany
     ''' Returns Nothing when the runtime isn't ready or no company has the focused row's database
     ''' name.
     ''' </summary>
-    Private Function FocusedCloudCompany() As VelratoCloudCompany
+    Private Function FocusedCloudCompany() As SilaCloudCompany
 
         If Not VelratoCloudRuntime.IsReady Then
 
@@ -332,7 +332,7 @@ Partial Public Class FrmChoseCombany
         If VelratoCloudRuntime.IsReady Then
 
             Dim databaseName As String = Convert.ToString(GridView1.GetFocusedRowCellValue("databasename"))
-            Dim focusedCompany As VelratoCloudCompany = VelratoCloudRuntime.Profile.Companies.
+            Dim focusedCompany As SilaCloudCompany = VelratoCloudRuntime.Profile.Companies.
                 FirstOrDefault(Function(company) company.Database = databaseName)
 
             If focusedCompany IsNot Nothing Then
@@ -399,7 +399,7 @@ Partial Public Class FrmChoseCombany
         Try
 
             Dim dataTable As DataTable = TryCast(GridControl1.DataSource, DataTable)
-            _markerDefaultKey = VelratoResidentStartupPolicy.ResolveDefault(dataTable,
+            _markerDefaultKey = SilaResidentStartupPolicy.ResolveDefault(dataTable,
                 VelratoResidentDeviceSettings.ReadDefault(My.Settings.server_name, My.Settings.Company_db))
 
         Catch

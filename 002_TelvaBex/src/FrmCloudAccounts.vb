@@ -28,7 +28,7 @@ Public Class FrmCloudAccounts
         snapshot.Columns.Add("CustomerName")
         snapshot.Columns.Add("State")
 
-        For Each client As VelratoCloudSavedAccount In VelratoCloudRuntime.SavedClients()
+        For Each client As SilaCloudSavedAccount In VelratoCloudRuntime.SavedClients()
             snapshot.Rows.Add(client.AccountId, client.CustomerName,
                               If(client.AccountId = VelratoCloudRuntime.ActiveClientId, "الحالي", "مرتبط"))
         Next

@@ -5,7 +5,7 @@ Imports DevExpress.XtraEditors
 Partial Public Class FrmCloudAdministration
 
     Private _password As String
-    Private _snapshot As VelratoCloudAdministrationSnapshot
+    Private _snapshot As SilaCloudAdministrationSnapshot
     Private _busy As Boolean
     Private ReadOnly _cancel As New Threading.CancellationTokenSource
     Private ReadOnly _selected As Guid?
@@ -23,7 +23,7 @@ Partial Public Class FrmCloudAdministration
     End Sub
 
     Private Sub BindSelectedCompany() Handles companiesView.FocusedRowChanged
-        Dim company As VelratoCloudCompany = TryCast(companiesView.GetFocusedRow(), VelratoCloudCompany)
+        Dim company As SilaCloudCompany = TryCast(companiesView.GetFocusedRow(), SilaCloudCompany)
         companyEditor.Text = If(company Is Nothing, "", company.CompanyName)
         ' The days editor applies only when the loaded snapshot is a trial, and stays disabled
         ' while busy.
@@ -95,7 +95,7 @@ Partial Public Class FrmCloudAdministration
     Private Async Function ContinuePending() As Task
         Dim pending = VelratoCloudRuntime.PendingAdministration()
         If pending Is Nothing Then Return
-        Dim status As VelratoCloudAdministrationInfo = Nothing
+        Dim status As SilaCloudAdministrationInfo = Nothing
         Dim notFound = False
         Try
             status = Await VelratoCloudRuntime.AdministrationStatusAsync(pending.RequestId, _cancel.Token)
@@ -139,7 +139,7 @@ Partial Public Class FrmCloudAdministration
     Private Async Sub CommandClicked(sender As Object, e As EventArgs) Handles saveButton.Click, resetButton.Click, newButton.Click, deleteDatabaseButton.Click, deleteCompanyButton.Click, deleteCustomerButton.Click
         If _busy OrElse _snapshot Is Nothing Then Return
         Dim action As String = Convert.ToString(CType(sender, SimpleButton).Tag)
-        Dim row As VelratoCloudCompany = TryCast(companiesView.GetFocusedRow(), VelratoCloudCompany)
+        Dim row As SilaCloudCompany = TryCast(companiesView.GetFocusedRow(), SilaCloudCompany)
         ' Create, DeleteCustomer and Rename may run with no focused row; every other action needs
         ' one, so row is never Nothing past this point for Reset, DeleteDatabase or DeleteCompany.
         If action <> "Create" AndAlso action <> "DeleteCustomer" AndAlso action <> "Rename" AndAlso row Is Nothing Then
@@ -172,7 +172,7 @@ Partial Public Class FrmCloudAdministration
         End If
         ' CompanyId is empty for Create, DeleteCustomer and a Rename with no row. TrialDays is
         ' always sent, limited by the spin editor to a whole number from 1 to 365.
-        Dim request = New VelratoCloudAdministrationRequest With {
+        Dim request = New SilaCloudAdministrationRequest With {
             .Action = action,
             .CompanyId = If(action = "Create" OrElse action = "DeleteCustomer", New Guid?(), If(row Is Nothing, New Guid?(), New Guid?(row.CompanyId))),
             .CustomerName = customerEditor.Text.Trim(),
@@ -241,7 +241,7 @@ Partial Public Class FrmCloudAdministration
         ' focus stays where the grid put it.
         If _selected.HasValue Then
             For row = 0 To companiesView.DataRowCount - 1
-                Dim company = TryCast(companiesView.GetRow(row), VelratoCloudCompany)
+                Dim company = TryCast(companiesView.GetRow(row), SilaCloudCompany)
                 If company IsNot Nothing AndAlso company.CompanyId = _selected.Value Then companiesView.FocusedRowHandle = row
             Next
         End If

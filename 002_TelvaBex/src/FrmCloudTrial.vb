@@ -11,7 +11,7 @@ Public Class FrmCloudTrial
     Private ReadOnly cancellation As New CancellationTokenSource
     Private context As VelratoCloudTrialPhoneContext
     Private challenge As VelratoCloudTrialPhoneChallenge
-    Private verification As VelratoCloudTrialVerification
+    Private verification As SilaCloudTrialVerification
     Private ReadOnly resendClock As New Stopwatch
     Private retrySeconds As Integer
     Private busy As Boolean
@@ -207,7 +207,7 @@ Public Class FrmCloudTrial
     ''' Paid companies are always selectable; an active trial only while its expiry, compared in
     ''' UTC, is after the server-trusted time. A missing company or an empty id never is.
     ''' </summary>
-    Private Shared Function CanSelectActivationCompany(company As VelratoCloudCompany, serverUtc As Date) As Boolean
+    Private Shared Function CanSelectActivationCompany(company As SilaCloudCompany, serverUtc As Date) As Boolean
         If company Is Nothing OrElse company.CompanyId = Guid.Empty Then Return False
         If company.Lifecycle = "Paid" Then Return True
         Return company.Lifecycle = "TrialActive" AndAlso
@@ -351,7 +351,7 @@ Public Class FrmCloudTrial
             activity.Text.Trim(), attemptId)
     End Function
 
-    Protected Overridable Function VerifyPhoneRequestAsync(challengeId As Guid, digits As String) As Task(Of VelratoCloudTrialPhoneProof)
+    Protected Overridable Function VerifyPhoneRequestAsync(challengeId As Guid, digits As String) As Task(Of SilaCloudTrialPhoneProof)
         Return VelratoCloudRuntime.VerifyTrialPhoneAsync(context, challengeId, digits, cancellation.Token)
     End Function
 
@@ -453,7 +453,7 @@ Public Class FrmCloudTrial
             dialog.AcceptButton = ok
             dialog.CancelButton = cancel
             If dialog.ShowDialog(Me) <> DialogResult.OK OrElse choiceList.SelectedIndex < 0 Then Return False
-            Dim selectedCompany = TryCast(choiceList.SelectedItem, VelratoCloudCompany)
+            Dim selectedCompany = TryCast(choiceList.SelectedItem, SilaCloudCompany)
             If selectedCompany Is Nothing Then Return False
             ' The picker is modal, so the account or activation context may have changed while it
             ' was open; the tenant and version captured before it must still match.
@@ -603,11 +603,11 @@ Public Class FrmCloudTrial
             Return
         End If
         SetBusy(True)
-        Dim result As VelratoCloudTrialPhoneProof
+        Dim result As SilaCloudTrialPhoneProof
         Try
             result = Await VerifyPhoneRequestAsync(challenge.ChallengeId, digits.ToString())
             If IsDisposed Then Return
-            verification = New VelratoCloudTrialVerification() With {.Context = context, .Result = result}
+            verification = New SilaCloudTrialVerification() With {.Context = context, .Result = result}
             SetStatus(status, "تم التحقق من رقم الواتساب.", 0)
         Catch ex As OperationCanceledException
             Return

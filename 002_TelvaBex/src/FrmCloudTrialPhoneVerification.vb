@@ -15,7 +15,7 @@ Public Class FrmCloudTrialPhoneVerification
     Private retrySeconds As Integer = 60
     Private busy As Boolean
 
-    Public Property Verification As VelratoCloudTrialVerification
+    Public Property Verification As SilaCloudTrialVerification
 
     Public Sub New(number As String, request As VelratoCloudTrialPhoneContext)
         Me.New(number, request, Nothing)
@@ -150,7 +150,7 @@ Public Class FrmCloudTrialPhoneVerification
                                                                        cancellation.Token)
             If IsDisposed Then Return
 
-            Verification = New VelratoCloudTrialVerification With {.Context = context, .Result = proof}
+            Verification = New SilaCloudTrialVerification With {.Context = context, .Result = proof}
             DialogResult = DialogResult.OK
         Catch ex As OperationCanceledException
         Catch ex As Exception

@@ -233,7 +233,7 @@ Public Class FrmCompany
         com_tamen_name.Select()
     End Sub
     Private Sub BtnPrint_Click(sender As Object, e As EventArgs) Handles BtnPrint.Click
-        Dim FrameInfo As New SilaReportFrameInfo With {
+        Dim FrameInfo As New VelratoReportFrameInfo With {
             .Title = SilaGridPrint.TitleFromCaption(Me.Text),
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

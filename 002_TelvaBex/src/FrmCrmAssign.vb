@@ -8,7 +8,7 @@ Imports DevExpress.XtraEditors
 Public Class FrmCrmAssign
     Inherits XtraForm
 
-    ReadOnly service As VelratoCrmService
+    ReadOnly service As SilaCrmService
     ReadOnly initialDeal As Long
     ReadOnly initialCase As Long
     ReadOnly parties As New DataTable
@@ -21,7 +21,7 @@ Public Class FrmCrmAssign
         End Get
     End Property
 
-    Public Sub New(service As VelratoCrmService, crmPartyIds As IEnumerable(Of Long),
+    Public Sub New(service As SilaCrmService, crmPartyIds As IEnumerable(Of Long),
                    Optional dealId As Long = 0, Optional caseId As Long = 0,
                    Optional defaultName As String = "")
         InitializeComponent()

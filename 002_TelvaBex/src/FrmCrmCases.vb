@@ -3,12 +3,12 @@ Imports DevExpress.XtraGrid.Views.Grid
 
 Public Class FrmCrmCases
 
-    Private ReadOnly service As VelratoCrmService
+    Private ReadOnly service As SilaCrmService
     Private allCases As DataTable
     Private loading As Boolean
     Private formatted As Boolean
 
-    Public Sub New(s As VelratoCrmService)
+    Public Sub New(s As SilaCrmService)
         InitializeComponent()
         service = s
         ' Loading on Shown lets load errors appear over the visible form.

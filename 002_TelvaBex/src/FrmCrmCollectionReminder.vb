@@ -129,7 +129,7 @@ Public Class FrmCrmCollectionReminder
             ' even when nothing is queued.
             whatsappRuntime.SaveWhatsAppLastMelsavelMessage(programSettingsNumber, message)
 
-            Dim debtRowModel As SilaSmsDebtRow = New SilaSmsDebtRow() With {
+            Dim debtRowModel As VelratoSmsDebtRow = New VelratoSmsDebtRow() With {
                 .SMS_TreeName = Me.accountName,
                 .SMS_TreeMelsavel = Me.balance,
                 .SMS_CurrName = Me.currencyName

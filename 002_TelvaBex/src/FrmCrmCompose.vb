@@ -2,7 +2,7 @@ Imports DevExpress.XtraEditors
 Imports System.Data.SqlClient
 Imports System.IO
 Public Class FrmCrmCompose
-    Private ReadOnly service As VelratoCrmService
+    Private ReadOnly service As SilaCrmService
     Private ReadOnly kind As String
     Private ReadOnly id As Long
     Private ReadOnly entityName As String
@@ -14,7 +14,7 @@ Public Class FrmCrmCompose
     Private selectedPath As String = ""
     Private attempted As Boolean
 
-    Public Sub New(s As VelratoCrmService, entityKind As String, entityId As Long)
+    Public Sub New(s As SilaCrmService, entityKind As String, entityId As Long)
         InitializeComponent()
         service = s
         kind = entityKind
@@ -42,7 +42,7 @@ Public Class FrmCrmCompose
         Dim reason = ""
         Try
             Using cn = service.OpenForCustomerFile()
-                ok = VelratoCrmService.CustomerOnlyAllowed(cn, partyId, Nothing)
+                ok = SilaCrmService.CustomerOnlyAllowed(cn, partyId, Nothing)
             End Using
         Catch ex As Exception
             reason = ex.Message

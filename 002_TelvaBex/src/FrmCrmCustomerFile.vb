@@ -6,7 +6,7 @@ Imports System.Net.Http
 Partial Public Class FrmCrmCustomerFile
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Private ReadOnly service As VelratoCrmService
+    Private ReadOnly service As SilaCrmService
     ''' <summary>
     ''' Key of the customer card that every load uses. It never changes for the life of the window.
     ''' </summary>
@@ -66,7 +66,7 @@ Partial Public Class FrmCrmCustomerFile
         {"Email", "بريد"}
     }
 
-    Public Sub New(s As VelratoCrmService, partyId As Long)
+    Public Sub New(s As SilaCrmService, partyId As Long)
         InitializeComponent()
         Me.service = s
         Me.cardPartyId = partyId

@@ -7,7 +7,7 @@ Partial Public Class FrmCrmDeals
     Inherits DevExpress.XtraEditors.XtraForm
 
     ' عقل شاشة «الصفقات» — العاملين يرون صفقاتهم المسندة، والمدير يرى المكتب كله ويوزع.
-    Private ReadOnly service As VelratoCrmService
+    Private ReadOnly service As SilaCrmService
     Private ReadOnly isManager As Boolean
     ' المسؤول فقط يرى الأرقام المالية (إن منحه المدير الصلاحية).
     Private ReadOnly canAmounts As Boolean
@@ -72,7 +72,7 @@ Partial Public Class FrmCrmDeals
     Friend WithEvents ThisMonthButton As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents StatusLabel As DevExpress.XtraEditors.LabelControl
 
-    Public Sub New(ByVal s As VelratoCrmService)
+    Public Sub New(ByVal s As SilaCrmService)
         InitializeComponent()
         service = s
         ' Access is read once, so a permission change only takes effect when the form is reopened.

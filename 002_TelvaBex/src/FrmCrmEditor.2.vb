@@ -36,7 +36,7 @@ Partial Public Class FrmCrmEditor
             {"Activity", "PartyId,Name,ActivityTypeId,Priority,OwnerUser,DueDate,Status,Result"},
             {"Case", "PartyId,Name,Description,Priority,DueDate,Status,Solution,CustomerAcknowledgment,ClosureReason"}}
         Dim access = service.GetAccess()
-        For Each columnName In VelratoCrmService.Columns(kind)
+        For Each columnName In SilaCrmService.Columns(kind)
             ' Amount columns get no editor at all without amount rights, so `editors` has no key
             ' for them.
             If (columnName = "ExpectedValue" OrElse columnName = "CurrencyId") AndAlso Not access.CanAmounts Then Continue For

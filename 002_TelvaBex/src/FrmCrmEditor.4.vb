@@ -8,7 +8,7 @@ Imports DevExpress.XtraGrid.Views.Grid
 Partial Public Class FrmCrmEditor
     Inherits XtraForm
 
-    Shared Sub FormatGrid(v As GridView, Optional s As VelratoCrmService = Nothing)
+    Shared Sub FormatGrid(v As GridView, Optional s As SilaCrmService = Nothing)
         VelratoWorkspaceThemeHelper.ApplyGrid(v)
         v.GroupPanelText = "اسحب عنوان عمود هنا لتجميع السجلات"
         v.OptionsClipboard.AllowCopy = DefaultBoolean.False

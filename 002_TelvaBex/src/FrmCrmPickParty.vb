@@ -52,7 +52,7 @@ Public Class FrmCrmPickParty
             cn.Open()
             ' An empty search makes @s=N'' true, so the first 500 undeleted parties by name are
             ' listed. Otherwise the trimmed text matches anywhere in name or phone.
-            parties = VelratoCrmService.Table(cn, Nothing,
+            parties = SilaCrmService.Table(cn, Nothing,
                 "SELECT TOP(500) PartyID,PartyName,Phone2 FROM dbo.TblParty WHERE ISNULL(Del,0)=0 AND (@s=N'' OR PartyName LIKE @like OR Phone2 LIKE @like) ORDER BY PartyName",
                 "@s", searchText, "@like", "%" & searchText & "%")
         End Using

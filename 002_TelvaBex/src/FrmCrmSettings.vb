@@ -143,7 +143,7 @@ Partial Public Class FrmCrmSettings
     End Function
 
     Private Sub LoadGeneral()
-        Dim settings As SilaCrmGeneralSettings = service.GeneralSettings()
+        Dim settings As VelratoCrmGeneralSettings = service.GeneralSettings()
         ' ضبط الإعدادات في قاعدة بيانات قديمة لا يضيع بلا إنذار: الحقول تُعطَّل والحفظ يُوقَف
         Dim available As Boolean = settings.Available
         StaleDaysSpin.Enabled = available

@@ -12,13 +12,13 @@ Partial Public Class FrmCrmToday
     ''' Holds the service passed to the constructor. InitializeComponent runs before it is set, so
     ''' anything reached from there must allow it to be Nothing.
     ''' </summary>
-    Private service As VelratoCrmService
+    Private service As SilaCrmService
     Private canAssign As Boolean
 
     Private ReadOnly pageNames() As String = {"متابعات اليوم", "المتأخر", "عملاء جدد",
         "طلبات خدمة مفتوحة", "فرص تحتاج خطوة قادمة", "كلفتُ بها"}
 
-    Public Sub New(ByVal s As VelratoCrmService)
+    Public Sub New(ByVal s As SilaCrmService)
         InitializeComponent()
         service = s
         Dim a = service.GetAccess()

@@ -137,7 +137,7 @@ Partial Public Class FrmCurrencyEsal
     ' ── حالة التحرير لكل مستند (مستقلة عن زر الحفظ) ──
     Private Sub AttachDocumentEditingState(sender As Object, e As EventArgs) Handles MyBase.Load
         SilaDocumentClassificationBinding.Attach(Me, ClassificationEditor,
-            Function() New SilaDocumentClassificationIdentity(
+            Function() New VelratoDocumentClassificationIdentity(
                 "receipt", OBJ.ToDec(EsalID.Text), OBJ.ToDec(DocumentType_Sheet)),
             Function() "", Sub(stored)
                            End Sub,

@@ -43,7 +43,7 @@ Partial Public Class FrmCurrencyEsal
                      ChHideTreeMelsavel_ma.Checked,
                      ChHideTreeMelsavel_da.Checked)
             Dim ChkHideTreeMelsavel As Boolean = ChkHideTreeRasedvar
-            Dim printNumberFormat = SilaNumberFormat.Capture(SourceCompany)
+            Dim printNumberFormat = VelratoNumberFormat.Capture(SourceCompany)
 
             Dim rep As New RptEsal
             Dim SelectQuery As String = "SELECT a.*, " &

@@ -103,7 +103,7 @@ Partial Public Class FrmCurrencyEsal
         RefreshCurrencyBranchBalancesAsync()
     End Sub
 
-    Private Sub ApplyCurrencyBranchBalance(ByVal debit As Boolean, ByVal balance As VelratoScopedAccountBalanceResult, ByVal rows As DataTable, ByVal tree As Long)
+    Private Sub ApplyCurrencyBranchBalance(ByVal debit As Boolean, ByVal balance As SilaScopedAccountBalanceResult, ByVal rows As DataTable, ByVal tree As Long)
         Dim amountControl = If(debit, TreeMelsavel_ma, TreeMelsavel_da)
         Dim scopeLabel = If(debit, CurrencyBalanceScopeMa, CurrencyBalanceScopeDa)
         ' The debit (_ma) side shows its rows in GridControl2 and the credit (_da) side in
@@ -186,7 +186,7 @@ Partial Public Class FrmCurrencyEsal
 
     Private Sub ApplyCurrencyReceiptBranchBalanceOutputPolicy(
         ByVal report As DevExpress.XtraReports.UI.XtraReport,
-        ByVal balance As VelratoScopedAccountBalanceResult,
+        ByVal balance As SilaScopedAccountBalanceResult,
         ByVal currencyName As String,
         ByVal hideBalance As Boolean)
 
@@ -201,7 +201,7 @@ Partial Public Class FrmCurrencyEsal
 
     Private Sub ApplyCurrencyReceiptBranchBalanceOutputPolicyWithFallback(
         ByVal report As DevExpress.XtraReports.UI.XtraReport,
-        ByVal balance As VelratoScopedAccountBalanceResult,
+        ByVal balance As SilaScopedAccountBalanceResult,
         ByVal currencyName As String,
         ByVal hideBalance As Boolean,
         ByVal fallbackAmount As Decimal?)

@@ -162,7 +162,7 @@ Partial Public Class FrmCurrencyEsal
         End If
         Me.Text = SelectedSheetName
         Dim TblSheetDr As DataRow = DT.Rows(0)
-        SilaDocumentNumbering.ApplyNumberEditor(DocumentNo, TblSheetDr)
+        VelratoDocumentNumbering.ApplyNumberEditor(DocumentNo, TblSheetDr)
         _sheetBranchId = If(DT.Columns.Contains("BranchID"),
                             SilaDimensionTags.ToId(TblSheetDr("BranchID")), 0L)
         SilaBranchBookNotice.ShowOnce(Me, CLng(DocumentType_Sheet), _sheetBranchId, SaveStatus, Nothing)

@@ -101,7 +101,7 @@ Partial Public Class FrmCurrencyEsal
         Dim TreeID_CurrencyRebah_Dec As Object = OBJ.ToDec(TreeDr("TreeID_CurrencyRebah"))
         Dim TreeID_CurrencyKhasara_Dec As Object = OBJ.ToDec(TreeDr("TreeID_CurrencyKhasara"))
         Dim SysCurrID_Dec As Object = OBJ.ToDec(SysCurrID)
-        Dim saveRequest As SilaReceiptFastSaveRequest = Nothing
+        Dim saveRequest As VelratoReceiptFastSaveRequest = Nothing
         Dim journalLinesProvider As System.Func(Of String, String, List(Of String))
 
         journalLinesProvider =
@@ -120,7 +120,7 @@ Partial Public Class FrmCurrencyEsal
 
         ' Copies of the current cultures go with the request so the background save formats like
         ' the UI does.
-        saveRequest = New SilaReceiptFastSaveRequest With {
+        saveRequest = New VelratoReceiptFastSaveRequest With {
             .ConnectionString = OBJ.SQLconn.ConnectionString,
             .Culture = CType(CultureInfo.CurrentCulture.Clone(), CultureInfo),
             .UiCulture = CType(CultureInfo.CurrentUICulture.Clone(), CultureInfo),
@@ -160,7 +160,7 @@ Partial Public Class FrmCurrencyEsal
         _fastSaveStatusOperation = SaveStatus.BeginOperation()
         ' Save runs through FastSaveGate, and CompleteFastSave gets the result. The last argument
         ' is the message shown if the save fails.
-        FastSaveGate.Run(Of SilaReceiptFastSaveResult)(
+        FastSaveGate.Run(Of VelratoReceiptFastSaveResult)(
             Function() SilaReceiptFastSave.Save(saveRequest),
             Sub(result)
                 CompleteFastSave(result, TextComment)
@@ -176,7 +176,7 @@ Partial Public Class FrmCurrencyEsal
     ''' Runs after a successful quick save. It shows the new numbers, writes user history, then
     ''' reloads the header and extras.
     ''' </summary>
-    Private Sub CompleteFastSave(ByVal result As SilaReceiptFastSaveResult, ByVal esalInfo As String)
+    Private Sub CompleteFastSave(ByVal result As VelratoReceiptFastSaveResult, ByVal esalInfo As String)
         Using SaveStatus.BeginLoading()
             ' The pending parties belonged to this save and are cleared once it succeeds.
             _pendingPartyMa = Nothing

@@ -6,7 +6,7 @@ Partial Class FrmCurrencyEsal
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
-        Me.ClassificationEditor = New TelvaBex.SilaDocumentClassificationEditor()
+        Me.ClassificationEditor = New TelvaBex.VelratoDocumentClassificationEditor()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FrmCurrencyEsal))
         Me.BtnImageEdit = New DevExpress.XtraEditors.Repository.RepositoryItemImageEdit()
         Me.GroupControl1 = New DevExpress.XtraEditors.GroupControl()

@@ -24,7 +24,7 @@ Partial Public Class FrmCurrencyEsal
     Friend WithEvents LabelControl28 As DevExpress.XtraEditors.LabelControl
     Friend WithEvents TreeName_Customer As DevExpress.XtraEditors.ComboBoxEdit
     Friend WithEvents SaveStatus As SilaSaveStatusBar
-    Friend WithEvents ClassificationEditor As SilaDocumentClassificationEditor
+    Friend WithEvents ClassificationEditor As VelratoDocumentClassificationEditor
 
     Private _referenceRefused As Boolean
     Private _currencyPrintBusy As Boolean

@@ -322,8 +322,8 @@ Public Class FrmCurrencySarf
   ''' <summary>
   ''' The frame carries the grid's current filter, so a printout states which rows it covers.
   ''' </summary>
-  Private Function BuildPrintFrame() As SilaReportFrameInfo
-    Dim frame As New SilaReportFrameInfo With {
+  Private Function BuildPrintFrame() As VelratoReportFrameInfo
+    Dim frame As New VelratoReportFrameInfo With {
       .Title = "العملات",
       .PrintedBy = Convert.ToString(UserCaption),
       .PrintedAt = Now

@@ -48,7 +48,7 @@ Partial Class FrmCustomerGroups
         Me.BtnDelete = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnSave = New DevExpress.XtraEditors.SimpleButton()
         Me.GroupControl4 = New DevExpress.XtraEditors.GroupControl()
-        Me.SaveStatus = New TelvaBex.VelratoSaveStatusBar()
+        Me.SaveStatus = New TelvaBex.SilaSaveStatusBar()
         Me.GridControl1 = New DevExpress.XtraGrid.GridControl()
         Me.GridView1 = New DevExpress.XtraGrid.Views.Grid.GridView()
         Me.colTreeID = New DevExpress.XtraGrid.Columns.GridColumn()
@@ -717,5 +717,5 @@ Partial Class FrmCustomerGroups
     Friend WithEvents CustomerMaxMelsavel As DevExpress.XtraEditors.TextEdit
     Friend WithEvents LabelControl3 As DevExpress.XtraEditors.LabelControl
     Friend WithEvents CustomerEstehqaqDay As DevExpress.XtraEditors.TextEdit
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
 End Class

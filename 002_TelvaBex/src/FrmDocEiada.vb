@@ -104,7 +104,7 @@ Public Class FrmDocEiada
         Fill_Grid()
     End Sub
     Private Sub BtnPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnPrint.Click
-        Dim printInfo As New SilaReportFrameInfo With {.Title = SilaGridPrint.TitleFromCaption(Me.Text), .PrintedBy = Convert.ToString(UserCaption), .PrintedAt = Now}
+        Dim printInfo As New VelratoReportFrameInfo With {.Title = SilaGridPrint.TitleFromCaption(Me.Text), .PrintedBy = Convert.ToString(UserCaption), .PrintedAt = Now}
         ' A filter line is printed only when both the number and the name are set.
         If OBJ.ToDec(EiadaTypeNo.Text) <> 0 AndAlso EiadaTypeName.Text.Trim.Length > 0 Then
             printInfo.FilterLines.Add("نوع القسم: " & EiadaTypeName.Text.Trim)

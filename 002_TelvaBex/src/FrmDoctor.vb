@@ -504,7 +504,7 @@ Public Class FrmDoctor
     End Sub
 
     Private Sub BtnPrint_Click(sender As Object, e As EventArgs) Handles BtnPrint.Click
-        Dim Rframe As New SilaReportFrameInfo With {
+        Dim Rframe As New VelratoReportFrameInfo With {
             .Title = SilaGridPrint.TitleFromCaption(Me.Text),
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

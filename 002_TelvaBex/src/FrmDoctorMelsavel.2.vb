@@ -14,9 +14,9 @@ Partial Public Class FrmDoctorMelsavel
     ''' <summary>
     ''' The plan is attached once and reused on later calls.
     ''' </summary>
-    Private Function ColumnPlan() As SilaReportColumnPlan
+    Private Function ColumnPlan() As VelratoReportColumnPlan
         If _columnPlan Is Nothing Then
-            _columnPlan = SilaReportColumnPlan.Attach(Me, GridView1, ColumnLayoutVersion,
+            _columnPlan = VelratoReportColumnPlan.Attach(Me, GridView1, ColumnLayoutVersion,
                 AddressOf HospitalColumnOrder, AddressOf HospitalDefaultsForOldLayout,
                 Nothing, AddressOf HospitalPrintWeight)
         End If

@@ -45,7 +45,7 @@ Partial Public Class FrmDoctorMelsavel
     ''' assigns them. Anything that reads them earlier must allow for that.
     ''' </summary>
     Private _columnPlan As VelratoReportColumnPlan
-    Private _shell As VelratoReportShellBinder
+    Private _shell As SilaReportShellBinder
 
     ''' <summary>
     ''' InitializeComponent must run before anything else in the constructor. Every WithEvents

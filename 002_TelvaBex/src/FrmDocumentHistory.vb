@@ -1,11 +1,11 @@
 Public Class FrmDocumentHistory
-    Private ReadOnly _request As SilaDocumentHistoryRequest
+    Private ReadOnly _request As VelratoDocumentHistoryRequest
 
     Public Sub New()
         InitializeComponent()
     End Sub
 
-    Friend Sub New(request As SilaDocumentHistoryRequest)
+    Friend Sub New(request As VelratoDocumentHistoryRequest)
         Me.New()
         _request = request
         ' With a null request the designer titles stay and no history is read.
@@ -23,7 +23,7 @@ Public Class FrmDocumentHistory
         Return MyBase.ProcessCmdKey(msg, keyData)
     End Function
 
-    Friend Sub Bind(result As SilaDocumentHistoryResult)
+    Friend Sub Bind(result As VelratoDocumentHistoryResult)
         ' A null result leaves the grid empty and the loading text in the summary.
         If result Is Nothing Then Return
         GridControl1.DataSource = result.Rows

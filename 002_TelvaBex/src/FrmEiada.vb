@@ -279,7 +279,7 @@ Public Class FrmEiada
     End Sub
 
     Private Sub BtnPrint_Click(sender As Object, e As EventArgs) Handles BtnPrint.Click
-        Dim frame As New SilaReportFrameInfo With {
+        Dim frame As New VelratoReportFrameInfo With {
             .Title = SilaGridPrint.TitleFromCaption(Text),
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

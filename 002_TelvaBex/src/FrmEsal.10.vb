@@ -216,7 +216,7 @@ Partial Public Class FrmEsal
             If OBJ.ToDec(EsalID.Text, Nothing) = 0 Then
                 ' The number comes from the numbering scheme, falling back to the serial after the
                 ' newest DocumentNo of the same type. EsalID is used only if both give nothing.
-                If DocumentNo.Text.Trim = "" Then DocumentNo.Text = SilaDocumentNumbering.NextOrClassic(CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)), TelvaBexModule.GetNextSerial(OBJ.GetValue("SELECT TOP(1) DocumentNo FROM TblEsal a WHERE EsalID<>" & OBJ.ToDec(EsalID.Text, Nothing) & "  AND DocumentType=" & DocumentType_Sheet & " ORDER BY EsalID DESC", "DocumentNo")), Nothing)
+                If DocumentNo.Text.Trim = "" Then DocumentNo.Text = VelratoDocumentNumbering.NextOrClassic(CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)), TelvaBexModule.GetNextSerial(OBJ.GetValue("SELECT TOP(1) DocumentNo FROM TblEsal a WHERE EsalID<>" & OBJ.ToDec(EsalID.Text, Nothing) & "  AND DocumentType=" & DocumentType_Sheet & " ORDER BY EsalID DESC", "DocumentNo")), Nothing)
 
                 Dim DebitAdditions As String
                 FatoraID.Text = OBJ.ToDec(TempFatoraID, Nothing)
@@ -265,7 +265,7 @@ Partial Public Class FrmEsal
                 ' Pending classification changes are flushed before the stored level is read back.
                 ' Reversing the order would load a stale level.
                 ClassificationEditor.FlushPending()
-                ClassificationEditor.Level = SilaDocumentClassificationChange.ReadStoredLevel(New SilaDocumentClassificationIdentity("receipt", CLng(OBJ.ToDec(EsalID.Text, Nothing)), CLng(OBJ.ToDec(DocumentType_Sheet, Nothing))))
+                ClassificationEditor.Level = SilaDocumentClassificationChange.ReadStoredLevel(New VelratoDocumentClassificationIdentity("receipt", CLng(OBJ.ToDec(EsalID.Text, Nothing)), CLng(OBJ.ToDec(DocumentType_Sheet, Nothing))))
                 ERR = OBJ.UpdateRowByQuery("SELECT TOP(1) * FROM TblEsal a WHERE EsalID=" & OBJ.ToDec(EsalID.Text, Nothing) & "  AND DocumentType=" & DocumentType_Sheet, Me)
                 If ERR <> "" Then FrmSilaErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmEsal.BtnSave_Click", Me, ERR, "") : Return
                 ' Saving an existing receipt always clears its deleted state. It also stamps the

@@ -188,7 +188,7 @@ Partial Public Class FrmEsal
 
     Private Sub ApplyReceiptBranchBalanceOutputPolicy(
             ByVal report As DevExpress.XtraReports.UI.XtraReport,
-            ByVal balance As VelratoScopedAccountBalanceResult,
+            ByVal balance As SilaScopedAccountBalanceResult,
             ByVal currencyName As String,
             ByVal hideBalance As Boolean)
         ApplyReceiptBranchBalanceOutputPolicyWithFallback(report, balance, currencyName, hideBalance, Nothing)
@@ -196,7 +196,7 @@ Partial Public Class FrmEsal
 
     Private Sub ApplyReceiptBranchBalanceOutputPolicyWithFallback(
             ByVal report As DevExpress.XtraReports.UI.XtraReport,
-            ByVal balance As VelratoScopedAccountBalanceResult,
+            ByVal balance As SilaScopedAccountBalanceResult,
             ByVal currencyName As String,
             ByVal hideBalance As Boolean,
             ByVal fallbackAmount As Decimal?)

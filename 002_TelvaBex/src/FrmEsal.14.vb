@@ -23,7 +23,7 @@ Partial Public Class FrmEsal
         If ((isDebitSide AndAlso (FormType_Number = 8 OrElse FormType_Number = 12)) OrElse (Not isDebitSide AndAlso FormType_Number = 9)) AndAlso IsUserKhazenaSearchRestricted("AllowChangeEsalKhazena") Then
             validAccount = OBJ.ToDec(OBJ.GetValue("SELECT COUNT(*) AS N FROM dbo.TblTree " & UserKhazenaSearchCondition("AllowChangeEsalKhazena", "a") &
                 " AND TreeID=" & accountID.ToString(System.Globalization.CultureInfo.InvariantCulture), "N"), Nothing) = 1
-        ElseIf VelratoFinancialTxnRights.CanOverrideBookGroup(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(User, Nothing))) Then
+        ElseIf SilaFinancialTxnRights.CanOverrideBookGroup(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(User, Nothing))) Then
             ' Users who may override the book group skip the parent check entirely.
             Return True
         Else
@@ -348,7 +348,7 @@ Partial Public Class FrmEsal
 
     ' One Enter progression for the whole receipt; the currency stop is allowed
     ' only with multi-currency access.
-    Private ReadOnly Property ReceiptChain As VelratoEnterChain
+    Private ReadOnly Property ReceiptChain As SilaEnterChain
         Get
             ' The chain is built once, so the stop list is fixed at first access.
             If _enterChain Is Nothing Then
@@ -361,7 +361,7 @@ Partial Public Class FrmEsal
                 ' Every editor under the transport tab, at any depth and in control order, follows
                 ' the note field.
                 AddReceiptTransportFields(XtraTabPageWelvezo, stops)
-                _enterChain = New VelratoEnterChain(Me, stops, AddressOf SelectSaveButton, AddressOf ReceiptStopAllowed)
+                _enterChain = New SilaEnterChain(Me, stops, AddressOf SelectSaveButton, AddressOf ReceiptStopAllowed)
                 _enterChain.AddMover(DocumentNo)
             End If
             Return _enterChain
@@ -382,7 +382,7 @@ Partial Public Class FrmEsal
 
     Private Sub AttachReceiptEnterChain(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Reading the property forces the chain to be built on Load.
-        Dim chain As VelratoEnterChain = ReceiptChain
+        Dim chain As SilaEnterChain = ReceiptChain
     End Sub
 
     ' Focuses the first blank badge, otherwise the receipt's main account field.
@@ -394,7 +394,7 @@ Partial Public Class FrmEsal
     End Sub
 
     Private Sub FocusReceiptStart()
-        Dim chain As VelratoEnterChain = ReceiptChain
+        Dim chain As SilaEnterChain = ReceiptChain
         Dim stops As List(Of Control) = chain.Stops()
         Dim badges() As Control = {ProjectName, BranchName, GarmetraAmalName, GarmetraAmalHarakaType}
 

@@ -125,7 +125,7 @@ Partial Public Class FrmEsal
 
     Private Sub AttachDocumentEditingState(sender As Object, e As EventArgs) Handles MyBase.Load
         SilaDocumentClassificationBinding.Attach(Me, ClassificationEditor,
-            Function() New SilaDocumentClassificationIdentity("receipt", CLng(OBJ.ToDec(EsalID.Text)), CLng(OBJ.ToDec(DocumentType_Sheet))),
+            Function() New VelratoDocumentClassificationIdentity("receipt", CLng(OBJ.ToDec(EsalID.Text)), CLng(OBJ.ToDec(DocumentType_Sheet))),
             Function() "",
             Sub(stored As SilaDocumentClassificationLevel)
             End Sub,
@@ -235,7 +235,7 @@ Partial Public Class FrmEsal
             .SupplierRootID = OBJ.ToDec(TreeDr("TreeID_Supplier")),
             .DefaultDate = defaultDate,
             .DiscountAccountID = EsalSmartImportTreeSetting(If(formNo = 9, "TreeID_AlKhasmAlMoktasab", "TreeID_AlKhasmAlMasmoh"))}
-        Dim hostContext = New SilaImportHostContext() With {
+        Dim hostContext = New VelratoImportHostContext() With {
             .FormType_Number = formNo,
             .DocumentType_Sheet = settings.SheetID,
             .CanCreateAccounts = True,

@@ -92,7 +92,7 @@ Partial Public Class FrmEsal
         Dim BalanceTreeID As Long = OBJ.ToDec(Dr.Rows(0)(If(FormType = 9, "TreeID_ma", "TreeID_da")))
         Dim BalanceCurrencyID As Long = OBJ.ToDec(Dr.Rows(0)("CurrID"))
         If BalanceCurrencyID <= 0 Then BalanceCurrencyID = SysCurrID
-        Dim BalanceResult As VelratoScopedAccountBalanceResult = Await VelratoScopedAccountBalance.ReadCurrentAsync(CompanySource, BalanceTreeID, BalanceCurrencyID, SysCurrID)
+        Dim BalanceResult As SilaScopedAccountBalanceResult = Await VelratoScopedAccountBalance.ReadCurrentAsync(CompanySource, BalanceTreeID, BalanceCurrencyID, SysCurrID)
         ' Reading the balance awaited, so the branch and the snapshot are checked again. If either
         ' changed, the report is dropped with no message.
         If BranchID <> CurrentBranchID OrElse Not Me.ReceiptPrintSnapshotAllowed(Dr, EsalID, DocumentType, FormType, UserID, CompanySource) Then Rpt.Dispose() : Exit Sub

@@ -138,7 +138,7 @@ Partial Public Class FrmEsal
                 If (IsNothing(Res) OrElse Res.Rows.Count = 0) Or FormType_Number = 0 Or DocumentType_Sheet = 0 Or SelectedTblEsalNo = "" Then XtraMessageBox.Show("لم يتم إختيار دفتر", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning) : Me.Close() : Exit Sub
                 Me.Text = SelectedSheetName
                 Dim NoRow As DataRow = Res.Rows(0)
-                SilaDocumentNumbering.ApplyNumberEditor(DocumentNo, NoRow)
+                VelratoDocumentNumbering.ApplyNumberEditor(DocumentNo, NoRow)
                 _sheetBranchId = If(Res.Columns.Contains("BranchID"),
                                     SilaDimensionTags.ToId(NoRow("BranchID")), 0L)
                 SilaBranchBookNotice.ShowOnce(Me, CLng(DocumentType_Sheet), _sheetBranchId, SaveStatus, Nothing)

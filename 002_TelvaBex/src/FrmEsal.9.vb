@@ -64,7 +64,7 @@ Partial Public Class FrmEsal
     Private Function StartFastSave() As Boolean
         Dim esalRow As DataRow = Nothing
         Dim qaidNoRow As DataRow = Nothing
-        Dim request As SilaReceiptFastSaveRequest
+        Dim request As VelratoReceiptFastSaveRequest
 
         ' RaiseLevelToSource reads FatoraID, FatoraType and FatoraMasrofID, so these labels must
         ' be filled before it runs.
@@ -104,7 +104,7 @@ Partial Public Class FrmEsal
         Dim EsalInfo As String = "الحساب المدين: [ " & TreeName_ma.Text & " ]  - الحساب الدائن: [ " & TreeName_da.Text &
             " ]  - القيمة: [ " & OBJ.ToDec(CurrEsalAlQema.Text, "0.000") & " ]  - الخصم: [ " & OBJ.ToDec(CurrEsalAlkhasm.Text, "0.000") &
             " ]  - البيان: [ " & EsalNote.Text.Trim & " ]   "
-        request = New SilaReceiptFastSaveRequest With {
+        request = New VelratoReceiptFastSaveRequest With {
         .ConnectionString = OBJ.SQLconn.ConnectionString,
         .Culture = DirectCast(System.Globalization.CultureInfo.CurrentCulture.Clone(), System.Globalization.CultureInfo),
         .UiCulture = DirectCast(System.Globalization.CultureInfo.CurrentUICulture.Clone(), System.Globalization.CultureInfo),
@@ -172,7 +172,7 @@ Partial Public Class FrmEsal
     ''' Runs after a successful background save. The loading flags stop control handlers from
     ''' reacting to the values written back.
     ''' </summary>
-    Private Sub CompleteFastSave(result As SilaReceiptFastSaveResult, esalInfo As String)
+    Private Sub CompleteFastSave(result As VelratoReceiptFastSaveResult, esalInfo As String)
         Dim loadingScope As IDisposable = SaveStatus.BeginLoading()
         Dim previousLoading = IsLoadingEsal
         ' The previous flag values are saved and restored in Finally, so a caller that was already
@@ -240,7 +240,7 @@ Partial Public Class FrmEsal
                     If FatoraInt <= 0 Then Continue For
 
                     Dim holderLevel = SilaDocumentClassificationChange.ReadStoredLevel(
-                    New SilaDocumentClassificationIdentity("invoice", FatoraInt, FatoraTypeInt))
+                    New VelratoDocumentClassificationIdentity("invoice", FatoraInt, FatoraTypeInt))
                     If holderLevel > SourceLevel Then SourceLevel = holderLevel
                 Next
             End If
@@ -248,7 +248,7 @@ Partial Public Class FrmEsal
             Dim GarmetraAmalIDInt As Long = OBJ.ToDec(GarmetraAmalID.Text)
             If GarmetraAmalIDInt > 0 Then
                 Dim holderLevel = SilaDocumentClassificationChange.ReadStoredLevel(
-                New SilaDocumentClassificationIdentity("workorder", GarmetraAmalIDInt, 7777))
+                New VelratoDocumentClassificationIdentity("workorder", GarmetraAmalIDInt, 7777))
                 If holderLevel > SourceLevel Then SourceLevel = holderLevel
             End If
 

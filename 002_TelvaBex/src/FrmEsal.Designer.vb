@@ -6,7 +6,7 @@ Partial Class FrmEsal
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        ClassificationEditor = New SilaDocumentClassificationEditor()
+        ClassificationEditor = New VelratoDocumentClassificationEditor()
         SaveStatus = New SilaSaveStatusBar()
         ReceiptBodyGrid = New TableLayoutPanel()
         ReceiptIdentityHeader = New TableLayoutPanel()

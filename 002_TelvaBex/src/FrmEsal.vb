@@ -106,7 +106,7 @@ Partial Public Class FrmEsal
     Friend WithEvents BtnSearchFatora As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents colIDNumber As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents colDocumentType As DevExpress.XtraGrid.Columns.GridColumn
-    Friend WithEvents ClassificationEditor As SilaDocumentClassificationEditor
+    Friend WithEvents ClassificationEditor As VelratoDocumentClassificationEditor
 
 #Region "Variables"
 

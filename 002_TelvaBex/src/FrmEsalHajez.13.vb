@@ -56,7 +56,7 @@ Partial Public Class FrmEsalHajez
 
         ' ===== Build fast save request =====
         ' AutoNumSanad=Leave so the worker fetches the real number directly
-        Dim request As New SilaReceiptFastSaveRequest With {
+        Dim request As New VelratoReceiptFastSaveRequest With {
             .TargetForm = Me,
             .OriginalHeaderRow = DrM1,
             .WarningControl = WarningSanadMa,
@@ -141,7 +141,7 @@ Partial Public Class FrmEsalHajez
                            ' invokes it rather than here.
                            Return SilaReceiptFastSave.Commit(request)
                        End Function,
-                       Sub(result As SilaReceiptFastSaveResult)
+                       Sub(result As VelratoReceiptFastSaveResult)
                            ' printAfter was evaluated before the handoff, so later changes to
                            ' LockSaveTmp do not affect printing.
                            CompleteFastSave(result, docNo, printAfter)

@@ -38,7 +38,7 @@ Partial Class FrmEsalHajez
     Friend WithEvents DonDocumentLable As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents DeletedDocumentLable As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents LblTitel As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents ClassificationEditor As SilaDocumentClassificationEditor
+    Friend WithEvents ClassificationEditor As VelratoDocumentClassificationEditor
     Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
     Friend WithEvents GroupInVisibleField As DevExpress.XtraEditors.GroupControl
     Friend WithEvents FatoraMasrofID As DevExpress.XtraEditors.LabelControl

@@ -38,7 +38,7 @@ Partial Public Class FrmEsalHajez
             ' editor twice.
             _classificationAttached = True
             SilaDocumentClassificationBinding.Attach(Me, ClassificationEditor,
-                Function() New SilaDocumentClassificationIdentity("receipt", OBJ.ToDec(EsalID.Text), OBJ.ToDec(DocumentType_Sheet)),
+                Function() New VelratoDocumentClassificationIdentity("receipt", OBJ.ToDec(EsalID.Text), OBJ.ToDec(DocumentType_Sheet)),
                 Function() "",
                 Sub(stored) Return,
                 EsalID, DocumentWait, DonDocumentLable)
@@ -167,7 +167,7 @@ Partial Public Class FrmEsalHajez
             Dim row As DataRow = ReadtblNumTbl.Rows(0)
             '------------------------------------------------------------------------------------
             ' Number editor: numbering follows the sheet row.
-            SilaDocumentNumbering.ApplyNumberEditor(DocumentNo, row)
+            VelratoDocumentNumbering.ApplyNumberEditor(DocumentNo, row)
             'Sheet-scoped branch requirement: one notice per book per session.
             _sheetBranchId = If(ReadtblNumTbl.Columns.Contains("BranchID"),
                                 SilaDimensionTags.ToId(row("BranchID")), 0)

@@ -78,7 +78,7 @@ Partial Public Class FrmEsalHajez
         Dim driverCostOn As Boolean = ChDriverCost.IsOn
         Dim isHajezCredit As Object = (WelvezoHajezType.SelectedIndex = 1 And WelvezoAlsefa.SelectedIndex = 1) And OBJ.ToDec(TreeID_da.Text) <> 0
         Dim creditTreeValue As Object = OBJ.ToDec(TreeID_da.Text)
-        Dim request As SilaReceiptFastSaveRequest = Nothing
+        Dim request As VelratoReceiptFastSaveRequest = Nothing
         Dim journalLines As Func(Of String, String, List(Of String)) =
             Function(creditAccount As String, creditNature As String) As List(Of String)
                 Dim lines As New List(Of String)
@@ -100,7 +100,7 @@ Partial Public Class FrmEsalHajez
 
         ' The cultures are cloned on the UI thread, so the worker receives the UI's number and
         ' date settings rather than its own thread defaults.
-        request = New SilaReceiptFastSaveRequest With {
+        request = New VelratoReceiptFastSaveRequest With {
             .ConnectionString = OBJ.SQLconn.ConnectionString,
             .Culture = CType(Globalization.CultureInfo.CurrentCulture.Clone(), Globalization.CultureInfo),
             .UiCulture = CType(Globalization.CultureInfo.CurrentUICulture.Clone(), Globalization.CultureInfo),
@@ -141,7 +141,7 @@ Partial Public Class FrmEsalHajez
         Return True
     End Function
 
-    Private Sub CompleteFastSave(ByVal result As SilaReceiptFastSaveResult,
+    Private Sub CompleteFastSave(ByVal result As VelratoReceiptFastSaveResult,
                                  ByVal esalInfo As String,
                                  ByVal hadEvent As Boolean)
         ' The loading scope covers writing the returned numbers back into the controls.

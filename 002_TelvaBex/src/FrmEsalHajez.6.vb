@@ -174,7 +174,7 @@ Partial Public Class FrmEsalHajez
                 ' The next number follows the last DocumentNo of this document type, ordered by
                 ' EsalID. EsalID is 0 here, so the filter only drops rows with ID 0.
                 Dim MaxCodeQry As String = "SELECT TOP(1) DocumentNo FROM TblEsal a WHERE EsalID<>" & OBJ.ToDec(EsalID.Text) & "  AND DocumentType=" & DocumentType_Sheet & " ORDER BY EsalID DESC"
-                DocumentNo.Text = SilaDocumentNumbering.NextOrClassic(OBJ.ToDec(DocumentType_Sheet), GetNextSerial(OBJ.GetValue(MaxCodeQry, "DocumentNo")), Nothing)
+                DocumentNo.Text = VelratoDocumentNumbering.NextOrClassic(OBJ.ToDec(DocumentType_Sheet), GetNextSerial(OBJ.GetValue(MaxCodeQry, "DocumentNo")), Nothing)
             End If
 
             FatoraID.Text = OBJ.ToDec(TempFatoraID)
@@ -239,7 +239,7 @@ Partial Public Class FrmEsalHajez
             ' Pending classification edits are flushed and the stored level reloaded before the
             ' row is rewritten from the form.
             ClassificationEditor.FlushPending()
-            ClassificationEditor.Level = SilaDocumentClassificationChange.ReadStoredLevel(New SilaDocumentClassificationIdentity("receipt", OBJ.ToDec(EsalID.Text), OBJ.ToDec(DocumentType_Sheet)))
+            ClassificationEditor.Level = SilaDocumentClassificationChange.ReadStoredLevel(New VelratoDocumentClassificationIdentity("receipt", OBJ.ToDec(EsalID.Text), OBJ.ToDec(DocumentType_Sheet)))
 
             ERR = OBJ.UpdateRowByQuery("SELECT TOP(1) * FROM TblEsal a WHERE EsalID=" & OBJ.ToDec(EsalID.Text) & "  AND DocumentType=" & DocumentType_Sheet, Me)
 

@@ -92,7 +92,7 @@ Partial Class FrmEsalHajez
         LabelControl7 = New DevExpress.XtraEditors.LabelControl()
         EsalID = New DevExpress.XtraEditors.TextEdit()
         GroupControl1 = New DevExpress.XtraEditors.GroupControl()
-        SaveStatus = New VelratoSaveStatusBar()
+        SaveStatus = New SilaSaveStatusBar()
         BtnReportDesigner = New DevExpress.XtraEditors.SimpleButton()
         LabelControl1 = New DevExpress.XtraEditors.LabelControl()
         BtnImageEdit = New DevExpress.XtraEditors.Repository.RepositoryItemImageEdit()

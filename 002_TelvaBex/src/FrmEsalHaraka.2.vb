@@ -176,7 +176,7 @@ Partial Public Class FrmEsalHaraka
 
         ' The format settings are captured once here. The lambda passed below reads the connection
         ' string again each time it is called.
-        Dim snap As SilaNumberFormat.Snapshot = SilaNumberFormat.Capture(connString)
+        Dim snap As VelratoNumberFormat.Snapshot = VelratoNumberFormat.Capture(connString)
 
         _receiptNumberGrid = SilaNumberDisplayHooks.AttachGridCaptured(
             Me,

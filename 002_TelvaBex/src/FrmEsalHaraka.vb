@@ -84,7 +84,7 @@ Partial Public Class FrmEsalHaraka
     ''' </summary>
     Private Const ColumnLayoutVersion As String = "S-C1488"
 
-    Private _columnPlan As SilaReportColumnPlan
+    Private _columnPlan As VelratoReportColumnPlan
 
     ''' <summary>
     ''' InitializeComponent must run before anything touches a control field, since every field

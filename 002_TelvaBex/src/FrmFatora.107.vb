@@ -97,7 +97,7 @@ Partial Public Class FrmFatora
 
             ' The guard runs before and after each background step, not only once.
             companyGuard.Invoke()
-            Dim pn As SilaMarbleInvoicePrintSnapshot = Await Task.Run(Function()
+            Dim pn As VelratoMarbleInvoicePrintSnapshot = Await Task.Run(Function()
                                                                            Return marbleLoaderContext.LoadInvoicePrintSnapshot(savedFatoraId, savedDocumentType, FatoraWage)
                                                                        End Function)
             ' The snapshot is disposed at End Using, so the lines and header are copied out to
@@ -199,7 +199,7 @@ Partial Public Class FrmFatora
                 SilaMarbleReportBrand.ApplyCompanyInfo(wages, pCompany.Rows(0))
             End If
 
-            Dim wagesNumberSnapshot As SilaNumberFormat.Snapshot = SilaNumberFormat.Capture(dbName)
+            Dim wagesNumberSnapshot As VelratoNumberFormat.Snapshot = VelratoNumberFormat.Capture(dbName)
             Dim wagesReportLines As DataTable = RptMarbleWagesSheet.CreateSafeTable(pNames)
             ' The amount in words totals Amount over the lines being printed, so a
             ' single-technician sheet shows only that technician's sum.

@@ -42,7 +42,7 @@ Partial Public Class FrmFatora
         Using ds = Await ReadSavedInvoicePrintBatchAsync(printContext)
             If ds Is Nothing Then Return False
         End Using
-        printContext.NumberFormats = SilaNumberFormat.Capture(printContext.Journal.ConnectionString)
+        printContext.NumberFormats = VelratoNumberFormat.Capture(printContext.Journal.ConnectionString)
         _invoicePrintReadContext = printContext
         Return True
     End Function

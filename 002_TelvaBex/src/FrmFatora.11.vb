@@ -231,7 +231,7 @@ Partial Public Class FrmFatora
             End If
             _pendingLineStoreMove = 0
 
-            Dim postingResult As SilaInvoicePostingResult
+            Dim postingResult As VelratoInvoicePostingResult
             If IsManufacturingBatchUiActive Then
                 If Not ManufacturingBatchSnapshotReady Then
                     Throw New InvalidOperationException("انتظر اكتمال قراءة منتجات التصنيع قبل الحفظ.")

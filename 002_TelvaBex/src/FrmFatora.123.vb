@@ -103,7 +103,7 @@ Partial Public Class FrmFatora
                     currentPermissionId,
                     currentScopeId)
             End Function
-        Dim RefreshResult As SilaInvoiceItemRatioRefreshResult
+        Dim RefreshResult As VelratoInvoiceItemRatioRefreshResult
         If useAsyncWriter Then
             RefreshResult = Await OBJ.RefreshInvoiceItemRatiosAsync(JournalContext.FatoraID, JournalContext.DocumentType, HasSavedMarbleDetails())
         Else

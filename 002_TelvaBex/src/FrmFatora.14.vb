@@ -18,7 +18,7 @@ Partial Public Class FrmFatora
 
     Private _expenseStatus As New LabelControl
     Private _expenseAllocationMenuItems As New List(Of DevExpress.XtraBars.BarCheckItem)
-    Private _expenseExpected As New List(Of SilaInvoiceExpenseLine)()
+    Private _expenseExpected As New List(Of VelratoInvoiceExpenseLine)()
     Private _expensePercentages As New Dictionary(Of Long, Decimal)()
     Private _expenseManualAmounts As New Dictionary(Of Long, Decimal?)()
     Private _expenseInvoice As Long = -1L
@@ -147,7 +147,7 @@ Partial Public Class FrmFatora
         If TelvaBexModule.OBJ.ToDec(TreeID_Khazena.Text, Nothing) = 0 AndAlso TempUser_Khazena > 0L Then
             headerValues("TreeID_Khazena") = TempUser_Khazena
         End If
-        _stagedSalesPosting = New SilaSalesInvoicePosting() With {
+        _stagedSalesPosting = New VelratoSalesInvoicePosting() With {
             .HeaderValues = headerValues,
             .ExpectedStamp = _salesReadStamp,
             .Authority = authority,
@@ -158,7 +158,7 @@ Partial Public Class FrmFatora
     End Sub
 
     Private Sub QueueStagedSalesPosting()
-        Dim staged As SilaSalesInvoicePosting = _stagedSalesPosting
+        Dim staged As VelratoSalesInvoicePosting = _stagedSalesPosting
         If staged IsNot Nothing Then
             Dim accountTree As Long = CLng(TelvaBexModule.OBJ.ToDec(TreeID.Text, Nothing))
             ' With no account tree on the form, the staged cashbox is used instead.

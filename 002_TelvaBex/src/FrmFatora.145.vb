@@ -53,7 +53,7 @@ Partial Public Class FrmFatora
                 ' index 2, which gives status 3. An unknown stage gives -1 and shows no status.
                 Dim storeStatusIndex = Array.IndexOf({"processing", "pending_review", "confirmed", "delivered"}, storeStage)
                 Me.SetOrderPathComboValue(
-                    If(storeStatusIndex >= 0, New Nullable(Of VelratoFatoraOrderPathStatus)(CType(CByte(storeStatusIndex + 1), VelratoFatoraOrderPathStatus)), Nothing),
+                    If(storeStatusIndex >= 0, New Nullable(Of SilaFatoraOrderPathStatus)(CType(CByte(storeStatusIndex + 1), SilaFatoraOrderPathStatus)), Nothing),
                     "إدارة الحالة من قائمة طلبات المتجر")
                 Return
             End If
@@ -122,7 +122,7 @@ Partial Public Class FrmFatora
 
         ' Combo items must keep the same order as the status values: index 0 to 3 maps to status 1
         ' to 4.
-        Dim requestedStatus = CType(CByte(selectedIndex + 1), VelratoFatoraOrderPathStatus)
+        Dim requestedStatus = CType(CByte(selectedIndex + 1), SilaFatoraOrderPathStatus)
         Dim invoiceId As Long = CLng(OBJ.ToDec(Me.FatoraID.Text, Nothing))
         If invoiceId <= 0 Then
             Me.RestoreOrderPathSelection("احفظ الفاتورة أولاً")
@@ -148,7 +148,7 @@ Partial Public Class FrmFatora
         Dim previousCaption As String = "لم يتم تحديد مسار الطلب"
         ' The status shown in the confirmation is sent with the change; if the stored status has
         ' moved on, the StateConflict branch reports it.
-        Dim expectedStatus As Nullable(Of VelratoFatoraOrderPathStatus) = Nothing
+        Dim expectedStatus As Nullable(Of SilaFatoraOrderPathStatus) = Nothing
         If Me._orderPathSnapshot IsNot Nothing AndAlso Me._orderPathSnapshot.CurrentStatus.HasValue Then
             expectedStatus = Me._orderPathSnapshot.CurrentStatus
             previousCaption = VelratoFatoraOrderPathService.GetStatusCaption(Me._orderPathSnapshot.CurrentStatus.Value)
@@ -171,7 +171,7 @@ Partial Public Class FrmFatora
                 Me.DocumentType_Sheet, invoiceId, requestedStatus,
                 CLng(OBJ.ToDec(TelvaBexModule.User, Nothing)), expectedStatus)
             Select Case changeResult.Outcome
-                Case VelratoFatoraOrderPathChangeOutcome.Changed
+                Case SilaFatoraOrderPathChangeOutcome.Changed
                     Dim previousChangeCaption = "لم يتم تحديد مسار الطلب"
                     If changeResult.PreviousStatus.HasValue Then
                         previousChangeCaption =
@@ -182,18 +182,18 @@ Partial Public Class FrmFatora
                         " ] من [ " & previousChangeCaption & " ] إلى [ " & requestedCaption & " ]"
                     ' History is written only when the outcome is Changed.
                     SetUserHistory(Me.DocumentType_Sheet, invoiceId, "تغيير مسار الطلب", historyDetail)
-                Case VelratoFatoraOrderPathChangeOutcome.StateConflict
+                Case SilaFatoraOrderPathChangeOutcome.StateConflict
                     DevExpress.XtraEditors.XtraMessageBox.Show(
                         "تم تغيير مسار الطلب من مستخدم آخر. تم تحديث البيانات؛ راجع الحالة ثم اختر المرحلة مرة أخرى.", "مسار الطلب",
                         MessageBoxButtons.OK, MessageBoxIcon.Information)
-                Case VelratoFatoraOrderPathChangeOutcome.PermissionDenied
+                Case SilaFatoraOrderPathChangeOutcome.PermissionDenied
                     DevExpress.XtraEditors.XtraMessageBox.Show("ليس لديك صلاحية تعديل الفاتورة", "مسار الطلب",
                         MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                Case VelratoFatoraOrderPathChangeOutcome.DeletedDocument
+                Case SilaFatoraOrderPathChangeOutcome.DeletedDocument
                     DevExpress.XtraEditors.XtraMessageBox.Show(
                         "الفاتورة محذوفة، ويمكن عرض أرشيف المسار فقط", "مسار الطلب",
                         MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                Case VelratoFatoraOrderPathChangeOutcome.NoChange
+                Case SilaFatoraOrderPathChangeOutcome.NoChange
                 Case Else
                     DevExpress.XtraEditors.XtraMessageBox.Show("تعذر تغيير مسار الطلب", "مسار الطلب",
                         MessageBoxButtons.OK, MessageBoxIcon.Warning)

@@ -178,7 +178,7 @@ Partial Public Class FrmFatora
 
             ' With one book it is used directly. With several, the operator picks, and
             ' cancelling returns Nothing.
-            Dim targetBookDescriptor As SilaOrderTargetBook = targets(0)
+            Dim targetBookDescriptor As VelratoOrderTargetBook = targets(0)
             If targets.Count > 1 Then
                 targetBookDescriptor = PickOrderWfBook(Me, targets)
                 If targetBookDescriptor Is Nothing Then Exit Sub
@@ -193,7 +193,7 @@ Partial Public Class FrmFatora
                 .TargetSheetID = targetBookDescriptor.SheetID,
                 .BeyondRemaining = extraFulfil
             }
-            Dim res As SilaOrderCreateResult = Await Task.Run(
+            Dim res As VelratoOrderCreateResult = Await Task.Run(
                 Function() SilaOrderDocumentFactory.CreateOrFetch(
                     connStr, OrderWfSheet, OrderWfDocument, request,
                     actor:=actor, branchScope:=branchScope))

@@ -35,7 +35,7 @@ Imports Convert = System.Convert
 Partial Public Class FrmFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Private Async Function ImportPastedLinesCoreAsync(lines As IList(Of VelratoInvoicePastedLine), options As VelratoInvoiceImportOptions, progress As IProgress(Of String), result As VelratoImportSaveResult) As Task
+    Private Async Function ImportPastedLinesCoreAsync(lines As IList(Of SilaInvoicePastedLine), options As SilaInvoiceImportOptions, progress As IProgress(Of String), result As SilaImportSaveResult) As Task
         ' ChSkipAddKmia is forced on for every line and restored from this value in Finally, even
         ' after cancellation or an exception.
         Dim skipOnHandWarningOriginal As Boolean = Me.ChSkipAddKmia.Checked
@@ -66,7 +66,7 @@ Partial Public Class FrmFatora
                 savedBeforeRunCount = Await CountSmartImportInvoiceLinesAsync()
                 ' New state for each line, so RejectMessage and Warnings never carry over from the
                 ' previous line. Null options become defaults.
-                _smartImportBatch = New SmartImportBatchState() With {.Options = If(options, New VelratoInvoiceImportOptions())}
+                _smartImportBatch = New SmartImportBatchState() With {.Options = If(options, New SilaInvoiceImportOptions())}
 
                 Me.ClearItemDetails(False)
                 Me.ChSkipAddKmia.Checked = True
@@ -146,7 +146,7 @@ Partial Public Class FrmFatora
         End Try
     End Function
 
-    Private Async Function SaveSmartImportSerialsAsync(line As VelratoInvoicePastedLine) As Task(Of String)
+    Private Async Function SaveSmartImportSerialsAsync(line As SilaInvoicePastedLine) As Task(Of String)
         Dim data As SmartImportSerialSaveData = SmartImportSerialSaveData.FromCurrentForm(Me, line)
 
         Dim serialError As String = Await Task.Run(Function() data.Save())

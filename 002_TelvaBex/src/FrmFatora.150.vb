@@ -37,7 +37,7 @@ Partial Public Class FrmFatora
             ' The company guard runs again after every await, because the scope can change while a
             ' read is pending.
             guard.Invoke()
-            Using snapshot As SilaMarbleInvoicePrintSnapshot =
+            Using snapshot As VelratoMarbleInvoicePrintSnapshot =
                 Await Task.Run(Function() factoryService.GetPrintSnapshotByFatoraID(invoiceId, documentType))
                 guard.Invoke()
                 ' OrElse short-circuits, so Rows(0) is read only when exactly one header row came
@@ -82,7 +82,7 @@ Partial Public Class FrmFatora
             If Not companyTable Is Nothing AndAlso companyTable.Rows.Count > 0 Then
                 SilaMarbleReportBrand.ApplyCompanyInfo(reportHeader, companyTable.Rows(0))
             End If
-            Dim numberSnapshot As SilaNumberFormat.Snapshot = SilaNumberFormat.Capture(connectionString)
+            Dim numberSnapshot As VelratoNumberFormat.Snapshot = VelratoNumberFormat.Capture(connectionString)
             Using report As New RptMarbleWorkOrderSketch()
                 Using frm As New FrmReport()
                     FrmReportsDesigner.ApplyLayoutFromXmlBytes(report, layoutBytes)

@@ -140,7 +140,7 @@ Partial Public Class FrmFatora
             End If
         End Sub
 
-        Friend Function uvo() As SilaInvoicePostingResult
+        Friend Function uvo() As VelratoInvoicePostingResult
             Return SilaInvoiceDocumentPostingService.ReadManufacturingCorrectionResult(
                 uvg,
                 uvh,
@@ -150,7 +150,7 @@ Partial Public Class FrmFatora
                 uvn._manufacturingEffectPendingApproved)
         End Function
 
-        Friend Function uvp() As SilaInventoryValuationPreview
+        Friend Function uvp() As VelratoInventoryValuationPreview
             Return SilaInvoiceDocumentPostingService.PreviewManufacturingCorrection(uvg, uvh, uvi, uvj)
         End Function
 
@@ -169,7 +169,7 @@ Partial Public Class FrmFatora
 
     Friend NotInheritable Class aww
 
-        Public uvs As SilaInvoicePostingResult
+        Public uvs As VelratoInvoicePostingResult
 
         Public uvt As awv
 
@@ -182,7 +182,7 @@ Partial Public Class FrmFatora
             End If
         End Sub
 
-        Friend Function uvu() As SilaInvoicePostingResult
+        Friend Function uvu() As VelratoInvoicePostingResult
             Return SilaInvoiceDocumentPostingService.ReadManufacturingCorrectionPublication(uvt.uvg, uvt.uvh, uvt.uvi, uvs)
         End Function
 
@@ -203,7 +203,7 @@ Partial Public Class FrmFatora
             End If
         End Sub
 
-        Friend Function uvx() As SilaInvoicePostingResult
+        Friend Function uvx() As VelratoInvoicePostingResult
             Return SilaInvoiceDocumentPostingService.SaveManufacturingCorrection(
                 uvw.uvg,
                 uvw.uvh,
@@ -222,7 +222,7 @@ Partial Public Class FrmFatora
 
         Public uvy As Long
 
-        Public uvz As Func(Of SilaMarbleServiceDefinition, Boolean)
+        Public uvz As Func(Of VelratoMarbleServiceDefinition, Boolean)
 
         Public Sub New(other As awy)
             If other IsNot Nothing Then
@@ -233,7 +233,7 @@ Partial Public Class FrmFatora
         ''' <summary>
         ''' Only enabled definitions match, so a disabled service with the same ID counts as absent.
         ''' </summary>
-        Friend Function uwa(definition As SilaMarbleServiceDefinition) As Boolean
+        Friend Function uwa(definition As VelratoMarbleServiceDefinition) As Boolean
             Return definition.ServiceItemID = uvy AndAlso definition.Enabled
         End Function
 
@@ -251,7 +251,7 @@ Partial Public Class FrmFatora
 
         Public uwf As Object
 
-        Friend Function uwg() As SilaInventoryValuationPreview
+        Friend Function uwg() As VelratoInventoryValuationPreview
             ' uwf is held as Object and converted with CBool only here, so a value that cannot
             ' become Boolean fails at this call, not when assigned.
             Return SilaInventoryValuationReplayService.Preview(uwb, uwc, uwd, uwe, CBool(uwf))
@@ -316,7 +316,7 @@ Partial Public Class FrmFatora
 
     Friend NotInheritable Class axd
 
-        Public uwo As SilaManufacturingProductUiRow
+        Public uwo As VelratoManufacturingProductUiRow
 
         Public uwp As FrmFatora
 
@@ -334,7 +334,7 @@ Partial Public Class FrmFatora
 
         Public uwr As SilaMarbleFactoryService
 
-        Public uws As SilaMarbleGroupDraft
+        Public uws As VelratoMarbleGroupDraft
 
         Friend Function uwt(name As String) As Decimal
             ' A missing column or a null value reads as 0, never as an error.
@@ -375,20 +375,20 @@ Partial Public Class FrmFatora
             End If
         End Sub
 
-        Friend Function uxc() As SilaMarbleCatalog
+        Friend Function uxc() As VelratoMarbleCatalog
             Return uwv.LoadCatalog(False)
         End Function
 
-        Friend Function uxd() As SilaMarbleGroupDraft
+        Friend Function uxd() As VelratoMarbleGroupDraft
             Return uwv.LoadGroupForLine(uww, uwx, uwy)
         End Function
 
-        Friend Function uxe(definition As SilaMarbleServiceDefinition) As SilaMarbleServiceDefinition
+        Friend Function uxe(definition As VelratoMarbleServiceDefinition) As VelratoMarbleServiceDefinition
             ' Builds a new definition, so the source is left unchanged. Every field is copied
             ' except SellingPrice, which is divided by uwz and rounded to 3 places away from zero.
             ' For example, 100 / 3.75 = 26.6666… becomes 26.667, and a midpoint such as 1.2345
             ' becomes 1.235. If uwz is 0, Decimal division throws.
-            Return New SilaMarbleServiceDefinition() With {
+            Return New VelratoMarbleServiceDefinition() With {
                     .ServiceItemID = definition.ServiceItemID,
                     .ServiceName = definition.ServiceName,
                     .SalesUnit = definition.SalesUnit,
@@ -417,11 +417,11 @@ Partial Public Class FrmFatora
             End If
         End Sub
 
-        Friend Function uxi(definition As SilaMarbleServiceDefinition) As Boolean
+        Friend Function uxi(definition As VelratoMarbleServiceDefinition) As Boolean
             Return definition.ServiceItemID = uxg AndAlso definition.Enabled
         End Function
 
-        Friend Function uxj() As List(Of SilaMarbleCutWageOption)
+        Friend Function uxj() As List(Of VelratoMarbleCutWageOption)
             Return uxh.uwv.LoadCutWageOptions(uxg)
         End Function
 
@@ -439,7 +439,7 @@ Partial Public Class FrmFatora
             End If
         End Sub
 
-        Friend Function uxm() As Dictionary(Of Long, SilaMarbleGroupDraft)
+        Friend Function uxm() As Dictionary(Of Long, VelratoMarbleGroupDraft)
             Return uxl.uxh.uwv.LoadGroupsForLines(uxl.uxh.uww, uxl.uxh.uwx, uxk)
         End Function
 
@@ -468,7 +468,7 @@ Partial Public Class FrmFatora
 
     Friend NotInheritable Class axj
 
-        Public uxr As SilaMarbleGroupDraft
+        Public uxr As VelratoMarbleGroupDraft
 
         Public uxs As axg
 
@@ -478,7 +478,7 @@ Partial Public Class FrmFatora
             End If
         End Sub
 
-        Friend Function uxt() As SilaMarbleSaveResult
+        Friend Function uxt() As VelratoMarbleSaveResult
             Return uxs.uxh.uwv.SaveGroup(uxr, Nothing)
         End Function
 
@@ -486,7 +486,7 @@ Partial Public Class FrmFatora
 
     Friend NotInheritable Class axk
 
-        Public uxu As List(Of SilaMarbleGroupDraft)
+        Public uxu As List(Of VelratoMarbleGroupDraft)
 
         Public uxv As axg
 
@@ -496,7 +496,7 @@ Partial Public Class FrmFatora
             End If
         End Sub
 
-        Friend Function uxw() As List(Of SilaMarbleSaveResult)
+        Friend Function uxw() As List(Of VelratoMarbleSaveResult)
             Return uxv.uxh.uwv.SaveGroups(uxu, Nothing)
         End Function
 
@@ -520,7 +520,7 @@ Partial Public Class FrmFatora
 
     Partial Friend NotInheritable Class axm
 
-        Public uyd As SilaSalesInvoicePosting
+        Public uyd As VelratoSalesInvoicePosting
 
         Public uye As FrmFatora
 
@@ -986,7 +986,7 @@ Partial Public Class FrmFatora
 
         Public vbx As ayh
 
-        Friend Function vby() As SilaMarbleInvoicePrintSnapshot
+        Friend Function vby() As VelratoMarbleInvoicePrintSnapshot
             Return vbo.ReadInvoicePrintSnapshot(
                 vbp,
                 vbq,

@@ -243,7 +243,7 @@ Partial Public Class FrmFatora
         Public WorkCulture As Globalization.CultureInfo
         Public ConnectionText As String
         Public SnapshotTask As Task(Of String)
-        Public Posting As SilaSalesInvoicePosting
+        Public Posting As VelratoSalesInvoicePosting
         Public PostingMessage As String
         Public DocIdValue As Object
         Public DataAccess As SilaDataAccess

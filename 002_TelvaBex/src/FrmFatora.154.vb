@@ -142,7 +142,7 @@ Partial Public Class FrmFatora
                         End If
                         ' Stays Nothing unless the condition below holds. The credit block further
                         ' down tests that same condition before touching it.
-                        Dim DtSilaStocks As List(Of SilaStockAccountShare) = Nothing
+                        Dim DtSilaStocks As List(Of VelratoStockAccountShare) = Nothing
                         Dim DecimalSingle As Decimal = vlr.ToDec(vmo, Nothing)
                         ' The currency figure is derived from the base amount. For example, vmo
                         ' 750 at vlz 3.75 gives 200. A zero vlz throws here, and the run ends in

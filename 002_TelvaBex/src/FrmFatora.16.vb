@@ -284,7 +284,7 @@ Partial Public Class FrmFatora
         EntrySnapshotDeniedColumns()
         ' This event is reached through the type name, so it is static. It is removed in
         ' EntryRow_Disposed; otherwise the service would keep this form referenced after close.
-        AddHandler SilaScreenLayoutService.LayoutRestored, AddressOf EntryRow_LayoutRestored
+        AddHandler VelratoScreenLayoutService.LayoutRestored, AddressOf EntryRow_LayoutRestored
         _entryKeyFilter = New EntryKeyNoteFilter(Me)
         ' The filter is application-wide and holds this form. EntryRow_Disposed removes and
         ' releases it.
@@ -375,7 +375,7 @@ Partial Public Class FrmFatora
             _entryMarbleDimBitmap.Dispose()
             _entryMarbleDimBitmap = Nothing
         End If
-        RemoveHandler SilaScreenLayoutService.LayoutRestored, AddressOf EntryRow_LayoutRestored
+        RemoveHandler VelratoScreenLayoutService.LayoutRestored, AddressOf EntryRow_LayoutRestored
         If _entryKeyFilter IsNot Nothing Then
             Application.RemoveMessageFilter(_entryKeyFilter)
             _entryKeyFilter.Release()

@@ -141,8 +141,8 @@ Partial Public Class FrmFatora
             ' Only the shared layout service's handler needs removing on dispose. Failures are
             ' captured and loading continues.
             AddHandler GridView1.ColumnPositionChanged, AddressOf ItemCount_ColumnChanged
-            AddHandler SilaScreenLayoutService.LayoutRestored, AddressOf ItemCount_LayoutRestored
-            AddHandler Me.Disposed, Sub() RemoveHandler SilaScreenLayoutService.LayoutRestored, AddressOf ItemCount_LayoutRestored
+            AddHandler VelratoScreenLayoutService.LayoutRestored, AddressOf ItemCount_LayoutRestored
+            AddHandler Me.Disposed, Sub() RemoveHandler VelratoScreenLayoutService.LayoutRestored, AddressOf ItemCount_LayoutRestored
             SyncItemCountSummary()
         Catch ex As Exception
             SilaFailureDiagnostics.Capture(ex, "FrmFatora.InstallItemCountSummary", "", Nothing)
@@ -526,7 +526,7 @@ Partial Public Class FrmFatora
     Private Function InvoiceApproveAllowed() As Boolean
         ' The transient flag is set only for a denied decision that is also transient.
         If SilaPermissionCatalog.DocumentPermissionKey(CLng(FormType_Number), "Approve") <> String.Empty Then
-            Dim decision As SilaPermissionDecision = SilaPermissionEvaluator.EvaluateDocumentDecision(CLng(FormType_Number), "Approve", True)
+            Dim decision As VelratoPermissionDecision = SilaPermissionEvaluator.EvaluateDocumentDecision(CLng(FormType_Number), "Approve", True)
             _approveCheckTransient = Not decision.ExecuteAllowed AndAlso decision.Transient
             Return decision.ExecuteAllowed
         End If

@@ -80,7 +80,7 @@ Partial Public Class FrmFatora
                " AND DocumentType=" & DocumentType_Sheet &
                " AND (" & If(FormType_Number = 14, "ISNULL(StoreID, 0)<>" & StoreIDValue, "(ISNULL(StoreID, 0) IN (0," & oldInternalStoreID & ") AND ISNULL(StoreID, 0)<>" & StoreIDValue & ")") & " OR ISNULL(TreeCostID, 0)<>" & TreeCostIDValue & " OR ISNULL(ProjectID, 0)<>" & ProjectIDValue & " OR ISNULL(BranchID, 0)<>" & BranchIDValue & ")"
     End Function
-    Private Function ApplyTwoTripEntryDisplay(session As VelratoInvoiceLineEntrySession) As Boolean
+    Private Function ApplyTwoTripEntryDisplay(session As SilaInvoiceLineEntrySession) As Boolean
         Dim oldDirty As Boolean = is_Dirty
         ' The version is bumped first so this read state carries the newest number for the totals
         ' applied below.
@@ -119,7 +119,7 @@ Partial Public Class FrmFatora
             completion.TrySetResult(applied)
         End Try
     End Function
-    Private Function ApplyTwoTripSingleRowDisplay(session As VelratoInvoiceLineEntrySession, lineID As Long) As Boolean
+    Private Function ApplyTwoTripSingleRowDisplay(session As SilaInvoiceLineEntrySession, lineID As Long) As Boolean
         Dim oldDirty As Boolean = is_Dirty
         FillGridRequestVersion += 1
         Dim completion As New TaskCompletionSource(Of Boolean)(TaskCreationOptions.RunContinuationsAsynchronously)

@@ -283,7 +283,7 @@ Partial Public Class FrmFatora
                Query
     End Function
 
-    Private Function EnsureInvoiceItemImageLoader() As SilaItemImageViewLoader
+    Private Function EnsureInvoiceItemImageLoader() As VelratoItemImageViewLoader
         ' Created once on first use. The repository is registered with the grid before the column
         ' is bound to it.
         If _itemImageViewLoader Is Nothing Then
@@ -296,7 +296,7 @@ Partial Public Class FrmFatora
             GridControl1.RepositoryItems.Add(_invoiceItemImageRepository)
             ReassertInvoiceItemImageColumnBinding()
 
-            _itemImageViewLoader = New SilaItemImageViewLoader(GridView1, colItemImage, "ItemID", AddressOf ApplyInvoiceItemImages, True)
+            _itemImageViewLoader = New VelratoItemImageViewLoader(GridView1, colItemImage, "ItemID", AddressOf ApplyInvoiceItemImages, True)
         End If
 
         Return _itemImageViewLoader
@@ -433,13 +433,13 @@ Partial Public Class FrmFatora
     End Sub
 
     Private Sub AttachInvoiceItemImageLayoutRestore(sender As Object, e As EventArgs) Handles MyBase.Load
-        AddHandler SilaScreenLayoutService.LayoutRestored, AddressOf InvoiceItemImageLayoutRestored
+        AddHandler VelratoScreenLayoutService.LayoutRestored, AddressOf InvoiceItemImageLayoutRestored
     End Sub
 
     Private Sub DetachInvoiceItemImageLayoutRestore(sender As Object, e As EventArgs) Handles Me.Disposed
         ' The layout service is reached by type name and outlives the form, so the handler is
         ' removed here and the loader disposed.
-        RemoveHandler SilaScreenLayoutService.LayoutRestored, AddressOf InvoiceItemImageLayoutRestored
+        RemoveHandler VelratoScreenLayoutService.LayoutRestored, AddressOf InvoiceItemImageLayoutRestored
         If _itemImageViewLoader IsNot Nothing Then
             _itemImageViewLoader.Dispose()
         End If
@@ -478,11 +478,11 @@ Partial Public Class FrmFatora
 
     Private Sub AttachInvoiceMinimumRowHeight(sender As Object, e As EventArgs) Handles MyBase.Load
         ApplyInvoiceMinimumRowHeight()
-        AddHandler SilaScreenLayoutService.LayoutRestored, AddressOf InvoiceMinimumRowHeightLayoutRestored
+        AddHandler VelratoScreenLayoutService.LayoutRestored, AddressOf InvoiceMinimumRowHeightLayoutRestored
     End Sub
 
     Private Sub DetachInvoiceMinimumRowHeight(sender As Object, e As EventArgs) Handles Me.Disposed
-        RemoveHandler SilaScreenLayoutService.LayoutRestored, AddressOf InvoiceMinimumRowHeightLayoutRestored
+        RemoveHandler VelratoScreenLayoutService.LayoutRestored, AddressOf InvoiceMinimumRowHeightLayoutRestored
     End Sub
 
     Private Sub InvoiceMinimumRowHeightLayoutRestored(restoredView As Object)

@@ -441,14 +441,14 @@ Partial Public Class FrmFatora
                                          newInvoice As Long, newSheet As Long) As Boolean
         Try
             Dim connectionString As String = OBJ.SQLconn.ConnectionString
-            Dim sourceExpenseLines As List(Of SilaInvoiceExpenseLine) =
+            Dim sourceExpenseLines As List(Of VelratoInvoiceExpenseLine) =
                 SilaInvoiceExpenseService.LoadLines(connectionString, srcInvoice, srcSheet)
             If sourceExpenseLines.Count > 0 Then
                 ' Only tree, notes and value are carried over, so the target's lines are saved as
                 ' new lines of their own.
-                Dim targetExpenseLines As List(Of SilaInvoiceExpenseLine) =
+                Dim targetExpenseLines As List(Of VelratoInvoiceExpenseLine) =
                     sourceExpenseLines.Select(
-                        Function(line) New SilaInvoiceExpenseLine() With {.ExpenseTreeId = line.ExpenseTreeId, .Notes = line.Notes, .Value = line.Value}).
+                        Function(line) New VelratoInvoiceExpenseLine() With {.ExpenseTreeId = line.ExpenseTreeId, .Notes = line.Notes, .Value = line.Value}).
                     ToList()
                 SilaInvoiceExpenseService.SaveLines(
                     connectionString, newInvoice, newSheet, targetExpenseLines,
@@ -462,14 +462,14 @@ Partial Public Class FrmFatora
                 "SELECT IDNumber,CostAllocationPercent,ManualExpenseAllocation FROM TblFatoraHaraka " &
                 "WHERE FatoraID=" & srcInvoice.ToString(Globalization.CultureInfo.InvariantCulture) & " AND DocumentType=" & srcSheet.ToString(Globalization.CultureInfo.InvariantCulture))
             If lines IsNot Nothing Then
-                Dim inputs As New Dictionary(Of Long, SilaInvoiceExpenseAllocationInput)
+                Dim inputs As New Dictionary(Of Long, VelratoInvoiceExpenseAllocationInput)
                 For Each row As DataRow In lines.Rows
                     Dim newId As Long
                     If map.TryGetValue(CLng(OBJ.ToDec(row("IDNumber"), Nothing)), newId) Then
                         ' Lines with a zero percent and no manual amount are skipped; a manual
                         ' amount of zero is still copied because only NULL counts as absent.
                         If OBJ.ToDec(row("CostAllocationPercent"), Nothing) <> 0D OrElse Not IsDBNull(row("ManualExpenseAllocation")) Then
-                            inputs(newId) = New SilaInvoiceExpenseAllocationInput() With {
+                            inputs(newId) = New VelratoInvoiceExpenseAllocationInput() With {
                                 .Percent = CDec(OBJ.ToDec(row("CostAllocationPercent"), Nothing)),
                                 .ManualAmount = If(IsDBNull(row("ManualExpenseAllocation")), CType(Nothing, Decimal?), CDec(OBJ.ToDec(row("ManualExpenseAllocation"), Nothing)))}
                         End If

@@ -268,7 +268,7 @@ Partial Public Class FrmFatora
         Dim row As DataRow = fatoraDT.Rows(0)
 
         snapshot.FatoraID = Convert.ToInt64(GetPrintDecimal(row, "FatoraID"))
-        snapshot.DisplayNo = If(Sheet_NumberPrefix <> "", SilaDocumentNumbering.DisplayNumber(GetPrintText(row, "DocumentNo", ""), snapshot.FatoraID), snapshot.FatoraID.ToString(System.Globalization.CultureInfo.InvariantCulture))
+        snapshot.DisplayNo = If(Sheet_NumberPrefix <> "", VelratoDocumentNumbering.DisplayNumber(GetPrintText(row, "DocumentNo", ""), snapshot.FatoraID), snapshot.FatoraID.ToString(System.Globalization.CultureInfo.InvariantCulture))
         snapshot.TreeID = Convert.ToInt64(GetPrintDecimal(row, "TreeID"))
         snapshot.CurrID = Convert.ToInt64(GetPrintDecimal(row, "CurrID"))
         ' A missing exchange rate defaults to 1, not 0.

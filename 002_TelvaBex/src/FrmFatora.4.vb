@@ -4,7 +4,7 @@ Imports System.Data.SqlClient
 Partial Public Class FrmFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Friend Sub ApplyManufacturingBatchDocument(ByVal document As SilaManufacturingBatchDocument, ByVal connection As String, ByVal invoice As Long, ByVal sheet As Long, Optional ByVal unitNames As IDictionary(Of Long, String) = Nothing, Optional ByVal storeNames As IDictionary(Of Long, String) = Nothing)
+    Friend Sub ApplyManufacturingBatchDocument(ByVal document As VelratoManufacturingBatchDocument, ByVal connection As String, ByVal invoice As Long, ByVal sheet As Long, Optional ByVal unitNames As IDictionary(Of Long, String) = Nothing, Optional ByVal storeNames As IDictionary(Of Long, String) = Nothing)
         ' Drops any document read for a memo, sheet or connection other than the one the form
         ' shows now, so a late result cannot overwrite the current memo.
         If Not IsManufacturingBatchUiActive OrElse document Is Nothing OrElse invoice <> CLng(OBJ.ToDec(FatoraID.Text, Nothing)) OrElse sheet <> CLng(DocumentType_Sheet) OrElse

@@ -30,7 +30,7 @@ Partial Public Class FrmFatora
             Function() CLng(DocumentType_Sheet),
             Function() CLng(OBJ.ToDec(FatoraID.Text, Nothing)),
             Function() LblTitel.Text,
-            VelratoDocumentHistoryStamps.Invoice,
+            SilaDocumentHistoryStamps.Invoice,
             New Control() {FatoraID})
     End Sub
 

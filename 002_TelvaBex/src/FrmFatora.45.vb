@@ -10,7 +10,7 @@ Partial Public Class FrmFatora
         ' In batch mode the product is added through the products page instead of this picker.
         If IsManufacturingBatchUiActive Then
             XtraTabControl1.SelectedTabPage = _manufacturingProductsPage
-            ManufacturingProductActionRequested(Nothing, New SilaManufacturingProductActionEventArgs("Add", Nothing))
+            ManufacturingProductActionRequested(Nothing, New VelratoManufacturingProductActionEventArgs("Add", Nothing))
             Return
         End If
 

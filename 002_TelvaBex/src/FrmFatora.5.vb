@@ -49,17 +49,17 @@ Partial Public Class FrmFatora
     Private Sub QueueManufacturingAutoCorrection()
         If IsDisposed OrElse Disposing Then Return
         ' The action is queued so it runs after the current handler returns.
-        BeginInvoke(CType(Sub() ManufacturingProductActionRequested(Me, New SilaManufacturingProductActionEventArgs("ApproveEffect", Nothing)), MethodInvoker))
+        BeginInvoke(CType(Sub() ManufacturingProductActionRequested(Me, New VelratoManufacturingProductActionEventArgs("ApproveEffect", Nothing)), MethodInvoker))
     End Sub
 
-    Private Function PreviewManufacturingValuationOffUiThread(ByVal proposedApproved As Boolean, Optional ByVal busyCaption As String = Nothing) As SilaInventoryValuationPreview
+    Private Function PreviewManufacturingValuationOffUiThread(ByVal proposedApproved As Boolean, Optional ByVal busyCaption As String = Nothing) As VelratoInventoryValuationPreview
         ' These values are read before the worker runs, so the lambda touches only locals and no
         ' controls.
         Dim connection = OBJ.SQLconn.ConnectionString
         Dim invoice = CLng(OBJ.ToDec(FatoraID.Text))
         Dim sheet = CLng(DocumentType_Sheet)
         Dim withDiscount = OBJ.ToDec(ProgDr("CostAsSarShra")) <> 0
-        Return RunPostingOffUiThread(Of SilaInventoryValuationPreview)(Function() _
+        Return RunPostingOffUiThread(Of VelratoInventoryValuationPreview)(Function() _
             SilaInvoiceDocumentPostingService.PreviewManufacturingCorrection(connection, invoice, sheet, proposedApproved, withDiscount),
             If(busyCaption, If(proposedApproved, "جارٍ الاعتماد…", "جارٍ إلغاء الاعتماد…")))
     End Function
@@ -127,7 +127,7 @@ Partial Public Class FrmFatora
 
     ' محتوى سطر واحد مكاناً يليق بتكلفة الحركة اللاحقة، إن حدثت؛
     ' يُحسب القياس نفسه: من الخطة الفعّالة حين تيسّرت.
-    Private Function ManufacturingValuationHint(ByVal preview As SilaInventoryValuationPreview, ByVal linkedWithdrawal As Boolean) As String
+    Private Function ManufacturingValuationHint(ByVal preview As VelratoInventoryValuationPreview, ByVal linkedWithdrawal As Boolean) As String
         ' Movements come from the effective changes when the plan is linked, otherwise from the
         ' value list.
         Dim lines = If(linkedWithdrawal, preview.EffectiveChanges.Rows.Count, preview.Values.Count)
@@ -163,7 +163,7 @@ Partial Public Class FrmFatora
             Return
         End If
         Dim proposedApproved As Object = (OBJ.ToDec(DocumentWait.Text) = 1)
-        Dim preview As SilaInventoryValuationPreview
+        Dim preview As VelratoInventoryValuationPreview
         Dim effectiveOnly As Boolean
         Try
             preview = PreviewManufacturingValuationOffUiThread(CBool(proposedApproved), "جارٍ الحساب…")

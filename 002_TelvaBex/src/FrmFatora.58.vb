@@ -306,7 +306,7 @@ Partial Public Class FrmFatora
         End If
         ' Header values are read at this point. Edits made on the form afterwards are not in this
         ' context.
-        Dim importContext As New SilaImportHostContext() With {
+        Dim importContext As New VelratoImportHostContext() With {
             .FormType_Number = FormType_Number,
             .DocumentType_Sheet = DocumentType_Sheet,
             .LblFatoraTitel = LblTitel.Text,

@@ -29,7 +29,7 @@ Partial Public Class FrmFatora
     ''' linkedWithdrawal chooses which change table fills the cost tab, proposedApproved picks the
     ''' EffectiveDate caption, and readOnlyView leaves a single close button.
     ''' </summary>
-    Private Function ShowManufacturingValuationPreviewDialog(preview As SilaInventoryValuationPreview, proposedApproved As Boolean, linkedWithdrawal As Boolean, readOnlyView As Boolean) As Boolean
+    Private Function ShowManufacturingValuationPreviewDialog(preview As VelratoInventoryValuationPreview, proposedApproved As Boolean, linkedWithdrawal As Boolean, readOnlyView As Boolean) As Boolean
         Dim accepted As Boolean = False
         ' The Using block disposes the dialog together with the tabs, grids and buttons added to
         ' it below.

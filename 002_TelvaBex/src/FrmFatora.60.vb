@@ -201,7 +201,7 @@ Partial Public Class FrmFatora
 
             If OBJ.ToDec(NewFatoraID) = 0 Then
                 Dim TempDocumentNo = OBJ.GetValue("SELECT TOP(1) DocumentNo FROM TblFatora a WHERE FatoraID<>" & OBJ.ToDec(NewFatoraID) & "  AND DocumentType=" & SheetNo & " ORDER BY FatoraID DESC", "DocumentNo")
-                DocumentNo.Text = SilaDocumentNumbering.NextOrClassic(OBJ.ToDec(SheetNo), GetNextSerial(TempDocumentNo), Nothing)
+                DocumentNo.Text = VelratoDocumentNumbering.NextOrClassic(OBJ.ToDec(SheetNo), GetNextSerial(TempDocumentNo), Nothing)
                 ERR = OBJ.AddFieldRow(ReturenedSheetNo, New Dictionary(Of String, Object) From {
                     {"SaveUser", User}
                 })

@@ -97,7 +97,7 @@ Partial Public Class FrmFatora
         ' Only the trimmed text is copied into the note.
         FatoraNote.Text = StoreFatoraNote.Text.Trim
     End Sub
-    Private Function OpenInvoiceDraftTool() As VelratoInvoiceDraftTools
+    Private Function OpenInvoiceDraftTool() As SilaInvoiceDraftTools
         ' The tool opens only for a saved invoice (ID > 0) that is pending (DocumentWait = 1). The
         ' document must not be marked done or deleted and must have no item entry in progress.
         ' Otherwise the user sees a message and Nothing is returned.
@@ -112,7 +112,7 @@ Partial Public Class FrmFatora
         End If
 
         Try
-            Return VelratoInvoiceDraftTools.OpenWithHeader(
+            Return SilaInvoiceDraftTools.OpenWithHeader(
                 OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(FatoraID.Text)), CLng(DocumentType_Sheet), CInt(FormType_Number),
                 GetInvoiceDocumentSnapshot(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(FatoraID.Text)), CLng(DocumentType_Sheet)),
                 GetInvoiceOriginalHeader())
@@ -121,7 +121,7 @@ Partial Public Class FrmFatora
             Return Nothing
         End Try
     End Function
-    Private Function ContinueInvoiceDraftTool(ByVal tool As VelratoInvoiceDraftTools,
+    Private Function ContinueInvoiceDraftTool(ByVal tool As SilaInvoiceDraftTools,
                                               Optional ByVal documentVersion As Long = -1) As Boolean
         ' A documentVersion of -1 skips the version comparison. Any mismatch or a closed form
         ' returns False without a message.
@@ -141,7 +141,7 @@ Partial Public Class FrmFatora
             Return False
         End Try
     End Function
-    Private Function ExecuteInvoiceDraftTool(ByVal tool As VelratoInvoiceDraftTools, ByVal statements As IEnumerable(Of String)) As Boolean
+    Private Function ExecuteInvoiceDraftTool(ByVal tool As SilaInvoiceDraftTools, ByVal statements As IEnumerable(Of String)) As Boolean
         ' Each batch first checks again that the tool still matches this invoice, sheet,
         ' connection and open pending state.
         If Not ContinueInvoiceDraftTool(tool) Then Return False
@@ -158,7 +158,7 @@ Partial Public Class FrmFatora
         End Try
     End Function
     Private Sub BtnSetSarPay_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnSetSarPay.Click
-        Dim Draft As VelratoInvoiceDraftTools = OpenInvoiceDraftTool()
+        Dim Draft As SilaInvoiceDraftTools = OpenInvoiceDraftTool()
         If Draft Is Nothing OrElse DonDocumentLable.Visible Then Exit Sub
         If OBJ.ToDec(FatoraID.Text) <= 0 OrElse OBJ.ToDec(DocumentWait.Text) = 1 Then
             ' Form types 2, 4 and 6 never have their prices updated here.

@@ -9,7 +9,7 @@ Imports CalbeRo
 Partial Public Class FrmFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Private Sub ConfigureManufacturingItemMenu(menu As DXPopupMenu, row As SilaManufacturingProductUiRow)
+    Private Sub ConfigureManufacturingItemMenu(menu As DXPopupMenu, row As VelratoManufacturingProductUiRow)
         ' With no row or no output, the menu is left unchanged.
         If row?.Output Is Nothing Then Return
 
@@ -248,15 +248,15 @@ Partial Public Class FrmFatora
 
 #Region "بند المصاريف المضمّن في شاشة الفواتير"
 
-    Friend ReadOnly Property InvoiceExpenseDraftLines As IEnumerable(Of SilaInvoiceExpenseLine)
+    Friend ReadOnly Property InvoiceExpenseDraftLines As IEnumerable(Of VelratoInvoiceExpenseLine)
         Get
             ' Without the expense grid there are no draft lines.
-            If _expenseEntry Is Nothing Then Return New List(Of SilaInvoiceExpenseLine)()
+            If _expenseEntry Is Nothing Then Return New List(Of VelratoInvoiceExpenseLine)()
             Return _expenseEntry.CommitLines()
         End Get
     End Property
 
-    Friend ReadOnly Property InvoiceExpenseExpectedLines As IEnumerable(Of SilaInvoiceExpenseLine)
+    Friend ReadOnly Property InvoiceExpenseExpectedLines As IEnumerable(Of VelratoInvoiceExpenseLine)
         Get
             Return _expenseExpected.Select(Function(line) SilaInvoiceExpenseGridUi.CloneLine(line)).ToArray()
         End Get
@@ -316,8 +316,8 @@ Partial Public Class FrmFatora
         Return percentages
     End Function
 
-    Friend Function GetInvoiceAllocationInputs() As IDictionary(Of Long, SilaInvoiceExpenseAllocationInput)
-        Dim inputs As New Dictionary(Of Long, SilaInvoiceExpenseAllocationInput)()
+    Friend Function GetInvoiceAllocationInputs() As IDictionary(Of Long, VelratoInvoiceExpenseAllocationInput)
+        Dim inputs As New Dictionary(Of Long, VelratoInvoiceExpenseAllocationInput)()
         Dim movement = InvoiceMovementTable()
         If movement Is Nothing Then Return inputs
         For Each pair In GetInvoiceAllocationPercentages()
@@ -328,7 +328,7 @@ Partial Public Class FrmFatora
             End If
             ' A pending entry wins even when it is Nothing, which clears a stored manual amount.
             If _expenseManualAmounts.ContainsKey(pair.Key) Then manual = _expenseManualAmounts(pair.Key)
-            inputs(pair.Key) = New SilaInvoiceExpenseAllocationInput() With {.Percent = pair.Value, .ManualAmount = manual}
+            inputs(pair.Key) = New VelratoInvoiceExpenseAllocationInput() With {.Percent = pair.Value, .ManualAmount = manual}
         Next
         Return inputs
     End Function

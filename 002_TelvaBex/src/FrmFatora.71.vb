@@ -192,8 +192,8 @@ Partial Public Class FrmFatora
         End If
     End Sub
 
-    Private Function CreateOrderPathService() As SilaFatoraOrderPathService
-        Return New SilaFatoraOrderPathService(OBJ.SQLconn.ConnectionString)
+    Private Function CreateOrderPathService() As VelratoFatoraOrderPathService
+        Return New VelratoFatoraOrderPathService(OBJ.SQLconn.ConnectionString)
     End Function
 
     Private Sub BeginOrderPathHeaderWrite()
@@ -281,7 +281,7 @@ Partial Public Class FrmFatora
         ElseIf _orderPathSnapshot Is Nothing OrElse Not _orderPathSnapshot.CurrentStatus.HasValue Then
             OrderPathCombo.ToolTip = "لم يتم تحديد مسار الطلب"
         Else
-            OrderPathCombo.ToolTip = "الحالة الحالية: " & SilaFatoraOrderPathService.GetStatusCaption(_orderPathSnapshot.CurrentStatus.Value)
+            OrderPathCombo.ToolTip = "الحالة الحالية: " & VelratoFatoraOrderPathService.GetStatusCaption(_orderPathSnapshot.CurrentStatus.Value)
         End If
     End Sub
 

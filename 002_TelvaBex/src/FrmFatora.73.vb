@@ -296,7 +296,7 @@ Partial Public Class FrmFatora
         End Using
     End Sub
 
-    Private Sub ApplyOrderWorkflowContent(snapshot As VelratoOrderStripSnapshot)
+    Private Sub ApplyOrderWorkflowContent(snapshot As SilaOrderStripSnapshot)
 
         Dim isPurchase = VelratoOrderWorkflowChain.IsPurchaseSide(snapshot.BookType)
         ' Any DocumentWait other than 1 counts as approved.

@@ -73,7 +73,7 @@ Partial Public Class FrmFatora
     End Function
 
     ''' <summary>Pick one book from a many-to-one candidate list (FrmSearch). Nothing = the user dismissed it.</summary>
-    Private Shared Function PickOrderWfBook(ByVal owner As IWin32Window, ByVal books As List(Of SilaOrderTargetBook)) As SilaOrderTargetBook
+    Private Shared Function PickOrderWfBook(ByVal owner As IWin32Window, ByVal books As List(Of VelratoOrderTargetBook)) As VelratoOrderTargetBook
         Dim t As New DataTable()
         t.Columns.Add("i", GetType(Long)) : t.Columns.Add("no", GetType(Long)) : t.Columns.Add("name", GetType(String))
         For Each b In books
@@ -224,8 +224,8 @@ Partial Public Class FrmFatora
     ''' The target preview from the CURRENT screen state. Rebuilds the per-line overrides from
     ''' the still-bound (item, unit, kmia) of every grid row.
     ''' </summary>
-    Private Function OrderWfScreenLines() As Dictionary(Of Long, SilaPurchaseLineOverride)
-        Dim lines As New Dictionary(Of Long, SilaPurchaseLineOverride)()
+    Private Function OrderWfScreenLines() As Dictionary(Of Long, VelratoPurchaseLineOverride)
+        Dim lines As New Dictionary(Of Long, VelratoPurchaseLineOverride)()
         Try
             ' Commits the cell being edited so its value is included in the lines read below.
             GridView1.CloseEditor()
@@ -245,7 +245,7 @@ Partial Public Class FrmFatora
                 ' Example: price 30 at currency rate 2 with unit kmia 6 gives a base price of
                 ' 30*2/6 = 10. A quantity of 5 gives 5*6 = 30 base units. Abs makes negative line
                 ' quantities count as positive.
-                lines(itemId) = New SilaPurchaseLineOverride() With {
+                lines(itemId) = New VelratoPurchaseLineOverride() With {
                     .BasePrice = CDec(OBJ.ToDec(GridView1.GetRowCellValue(i, colCurrSar), Nothing)) * dCurr / dKmia,
                     .BaseQty = Math.Abs(CDec(OBJ.ToDec(GridView1.GetRowCellValue(i, colFatoraKmia), Nothing))) * dKmia
                 }
@@ -287,15 +287,15 @@ Partial Public Class FrmFatora
     ''' <summary>Subscribe to the shared layout service so the progress columns return after a layout restore.</summary>
     Private Sub OrderWorkflowLineColumnsAttach(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Remove-then-add keeps a single subscription even if Load runs more than once.
-        RemoveHandler SilaScreenLayoutService.LayoutRestored, AddressOf OrderWorkflowLineColumnsLayoutRestored
-        AddHandler SilaScreenLayoutService.LayoutRestored, AddressOf OrderWorkflowLineColumnsLayoutRestored
+        RemoveHandler VelratoScreenLayoutService.LayoutRestored, AddressOf OrderWorkflowLineColumnsLayoutRestored
+        AddHandler VelratoScreenLayoutService.LayoutRestored, AddressOf OrderWorkflowLineColumnsLayoutRestored
     End Sub
 
     ''' <summary>Unsubscribe from the app-wide shared layout service when the form closes.</summary>
     Private Sub OrderWorkflowLineColumnsDetach(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         ' The service's event holds a reference to this form, so it must be detached on close or
         ' the closed form stays reachable.
-        RemoveHandler SilaScreenLayoutService.LayoutRestored, AddressOf OrderWorkflowLineColumnsLayoutRestored
+        RemoveHandler VelratoScreenLayoutService.LayoutRestored, AddressOf OrderWorkflowLineColumnsLayoutRestored
     End Sub
 
     ''' <summary>After this grid's layout is restored, re-apply the progress columns (deferred).</summary>

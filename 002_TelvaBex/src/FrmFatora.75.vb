@@ -230,11 +230,11 @@ Partial Public Class FrmFatora
     End Class
 
     Private NotInheritable Class ValuationProgressRelay
-        Implements IProgress(Of SilaValuationProgressInfo), IDisposable
+        Implements IProgress(Of VelratoValuationProgressInfo), IDisposable
         Private ReadOnly _owner As Form
         Private ReadOnly _gate As New Object
         Private ReadOnly _clock As Stopwatch = Stopwatch.StartNew
-        Private _latest As SilaValuationProgressInfo
+        Private _latest As VelratoValuationProgressInfo
         Private _version As Integer
         Private _appliedVersion As Integer
         Private _stage As String
@@ -244,7 +244,7 @@ Partial Public Class FrmFatora
         Public Sub New(owner As Form, defaultStage As String)
             _owner = owner
             If Not String.IsNullOrEmpty(defaultStage) Then
-                _latest = New SilaValuationProgressInfo(defaultStage, 0, 0)
+                _latest = New VelratoValuationProgressInfo(defaultStage, 0, 0)
                 ' Version 1 lets the first Pump after the delay show the window with the default
                 ' stage at zero, even before the worker reports.
                 _version = 1
@@ -255,7 +255,7 @@ Partial Public Class FrmFatora
         ''' Report only stores the newest value and bumps the version under the lock. Reports
         ''' arriving between two Pump calls are collapsed into the latest one.
         ''' </summary>
-        Public Sub Report(value As SilaValuationProgressInfo) Implements IProgress(Of SilaValuationProgressInfo).Report
+        Public Sub Report(value As VelratoValuationProgressInfo) Implements IProgress(Of VelratoValuationProgressInfo).Report
             ' Progress<T> comes from the valuation worker thread. The pump decides
             ' UI visibility later; Report must never touch the window inline.
             If value Is Nothing Then Return
@@ -270,7 +270,7 @@ Partial Public Class FrmFatora
         ''' _appliedVersion are read outside the lock for that reason.
         ''' </summary>
         Public Sub Pump()
-            Dim latest As SilaValuationProgressInfo
+            Dim latest As VelratoValuationProgressInfo
             Dim version As Integer
             SyncLock _gate
                 latest = _latest

@@ -64,7 +64,7 @@ Partial Public Class FrmFatora
         Public BaseType As Long
         Public SavedHeaderRow As DataRow
         Public BalanceOmitted As Boolean
-        Public BalanceResult As VelratoScopedAccountBalanceResult
+        Public BalanceResult As SilaScopedAccountBalanceResult
         Public WorkBranchID As Long
         Public SalePricesAllowed As Boolean
         Public NumberFormats As VelratoNumberFormat.Snapshot
@@ -154,7 +154,7 @@ Partial Public Class FrmFatora
     End Class
 
     Private NotInheritable Class SmartImportBatchState
-        Public Property Options As New VelratoInvoiceImportOptions
+        Public Property Options As New SilaInvoiceImportOptions
         Public Property RejectMessage As String = ""
         Public ReadOnly Property Warnings As New List(Of String)
     End Class

@@ -50,7 +50,7 @@ Partial Public Class FrmFatora
                 ' parse still runs the action, and the loop then stops at the check below.
                 quantity = Decimal.Round(quantity, 3, MidpointRounding.AwayFromZero)
 
-                Dim actionArgs As New SilaManufacturingProductActionEventArgs("Quantity", row)
+                Dim actionArgs As New VelratoManufacturingProductActionEventArgs("Quantity", row)
                 If insideAction Then
                     Await ExecuteManufacturingProductActionAsync(actionArgs)
                     ResetQuantityAcknowledgement()
@@ -91,7 +91,7 @@ Partial Public Class FrmFatora
         _manufacturingProductsUi.SetStatus("جاري قراءة منتجات التصنيع...", False, False)
         ApplyManufacturingBatchUiState(False)
         Try
-            Dim document As SilaManufacturingBatchDocument
+            Dim document As VelratoManufacturingBatchDocument
             Dim outputNames As Tuple(Of Dictionary(Of Long, String), Dictionary(Of Long, String))
             If invoice > 0 Then
                 document = Await Task.Run(Function() SilaManufacturingProductHub.ReadBatch(connection, invoice, sheet))
@@ -105,7 +105,7 @@ Partial Public Class FrmFatora
                 ' An unsaved document has no batch to read, so only joint-cost availability is
                 ' fetched.
                 Dim jointCostAvailable = Await Task.Run(Function() RawMaterialsOutputDates.JointCostExists(connection))
-                document = New SilaManufacturingBatchDocument() With {.FatoraID = 0L, .DocumentType = sheet, .DocumentWait = 1, .JointCostAvailable = jointCostAvailable}
+                document = New VelratoManufacturingBatchDocument() With {.FatoraID = 0L, .DocumentType = sheet, .DocumentWait = 1, .JointCostAvailable = jointCostAvailable}
                 outputNames = Tuple.Create(New Dictionary(Of Long, String)(), New Dictionary(Of Long, String)())
             End If
             If ManufacturingBatchContextCurrent(version, connection, invoice, sheet) Then
@@ -155,7 +155,7 @@ Partial Public Class FrmFatora
         Return gridTask.Result AndAlso expenseTask.Result AndAlso legacySourceTask.Result AndAlso Not _expenseReadPending AndAlso Not _expenseReadFailed
     End Function
 
-    Private Async Sub ManufacturingProductActionRequested(sender As Object, e As SilaManufacturingProductActionEventArgs)
+    Private Async Sub ManufacturingProductActionRequested(sender As Object, e As VelratoManufacturingProductActionEventArgs)
         Await RunManufacturingProductActionAsync(e, False)
     End Sub
 End Class

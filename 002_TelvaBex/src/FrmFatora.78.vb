@@ -10,7 +10,7 @@ Partial Public Class FrmFatora
     ''' A batch click made while another action is running is ignored.
     ''' Any UI/SQL failure is reported instead of being swallowed.
     ''' </summary>
-    Private Async Function RunManufacturingProductActionAsync(ByVal e As SilaManufacturingProductActionEventArgs, ByVal suppressAcknowledgement As Boolean) As Task(Of Boolean)
+    Private Async Function RunManufacturingProductActionAsync(ByVal e As VelratoManufacturingProductActionEventArgs, ByVal suppressAcknowledgement As Boolean) As Task(Of Boolean)
         ' serialize the whole workflow (capture, DB, UI rebuild, visual sync, per-serial acknowledge);
         ' a concurrent batch click is ignored instead of racing this one
         If _manufacturingBatchActionBusy Then Return False

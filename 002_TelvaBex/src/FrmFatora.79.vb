@@ -16,7 +16,7 @@ Partial Public Class FrmFatora
         invoice As Long, _
         sheet As Long, _
         operation As Func(Of String, VelratoManufacturingBatchDocument), _
-        currentOutputs As List(Of VelratoManufacturingBatchOutput), _
+        currentOutputs As List(Of SilaManufacturingBatchOutput), _
         inherentChange As Boolean) As Task(Of VelratoManufacturingBatchDocument)
 
         Dim operationConnection As String = connection
@@ -90,7 +90,7 @@ Partial Public Class FrmFatora
         End If
         Dim disc As Object = OBJ.ToDec(CurrAlkhasmNisba.Tag, Nothing)
 
-        Dim request As New VelratoInvoicePostingRequest With {
+        Dim request As New SilaInvoicePostingRequest With {
             .FatoraID = operationInvoice,
             .SheetID = operationSheet,
             .FormType = 14,

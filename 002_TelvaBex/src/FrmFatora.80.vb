@@ -14,7 +14,7 @@ Partial Public Class FrmFatora
 
 #Region "Manufacturing Product Templates"
 
-    Private Async Function PickManufacturingProductAsync(connection As String, sheet As Long, version As Integer, invoice As Long) As Task(Of VelratoManufacturingBatchOutput)
+    Private Async Function PickManufacturingProductAsync(connection As String, sheet As Long, version As Integer, invoice As Long) As Task(Of SilaManufacturingBatchOutput)
 
         Dim itemIds As Long() = Await Task.Run(Function() GetManufacturingProductItemIds(connection, sheet))
         ' The await may finish after the user has moved to another invoice, sheet or connection,

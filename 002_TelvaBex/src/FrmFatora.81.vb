@@ -62,7 +62,7 @@ Partial Class FrmFatora
                 End If
             Next
 
-            Dim draft As SilaManufacturingBatchDocument
+            Dim draft As VelratoManufacturingBatchDocument
             ' DocumentWait 0 takes the approved-edit path. Any other value redistributes the draft
             ' directly.
             If OBJ.ToDec(DocumentWait.Text, Nothing) = 0D Then
@@ -202,7 +202,7 @@ Partial Class FrmFatora
                 ' Number fallback order: the reserved serial, then the next serial after the last
                 ' unmarked number (not on POS sheets), then the invoice ID itself.
                 If DocumentNo.Text.Trim = "" AndAlso Sheet_Fatora_POS <> 1 Then
-                    DocumentNo.Text = GetNextSerial(SilaDocumentNumbering.LastSkippingMarked(documentType, invoiceHeader.PreviousDocumentNo))
+                    DocumentNo.Text = GetNextSerial(VelratoDocumentNumbering.LastSkippingMarked(documentType, invoiceHeader.PreviousDocumentNo))
                 End If
                 If DocumentNo.Text.Trim = "" Then DocumentNo.Text = FatoraID.Text.Trim
             End Using

@@ -79,9 +79,9 @@ Partial Public Class FrmFatora
         Dim currentContextIDSync As Integer = _manufacturingBatchReadVersion
         Dim statementsSync As String() = statements.ToArray()
         Dim assignedOutputLineIDSync As Long = ManufacturingBatchAssignedOutputLineID
-        Dim snapshotSync As SilaManufacturingBatchDocument = ManufacturingBatchSnapshot
+        Dim snapshotSync As VelratoManufacturingBatchDocument = ManufacturingBatchSnapshot
         Try
-            Dim documentOwner As SilaManufacturingBatchDocument
+            Dim documentOwner As VelratoManufacturingBatchDocument
             If useAsyncIO Then
                 documentOwner = Await Task.Run(Function()
                                                    Return SilaManufacturingBatchService.ExecuteRawDraft(
@@ -121,14 +121,14 @@ Partial Public Class FrmFatora
         Dim documentTypeSync As Long = CLng(DocumentType_Sheet)
         Dim currentContextIDSync As Integer = _manufacturingBatchReadVersion
         Dim assignedOutputLineIDSync As Long = ManufacturingBatchAssignedOutputLineID
-        Dim snapshotSync As SilaManufacturingBatchDocument = ManufacturingBatchSnapshot
+        Dim snapshotSync As VelratoManufacturingBatchDocument = ManufacturingBatchSnapshot
         ' The current culture is cloned here so that the background thread formats inserted values
         ' with the user's culture rather than its own.
         Dim currentCultureSync As CultureInfo = CType(CultureInfo.CurrentCulture.Clone(), CultureInfo)
         ' The lambda builds its statements from this array, never from the caller's sequence.
         Dim fieldsSnapshot As KeyValuePair(Of String, Object)() = PrivaFen.MainLibalary.OsamaLibalary.SnapshotFieldValues(fieldsToInsert)
         Try
-            Dim createDocument As Func(Of SilaManufacturingBatchDocument) = Function() SilaManufacturingBatchService.ExecuteRawDraftWithIndependentDraftHash(
+            Dim createDocument As Func(Of VelratoManufacturingBatchDocument) = Function() SilaManufacturingBatchService.ExecuteRawDraftWithIndependentDraftHash(
                     connectionStringSync, documentIDSync, documentTypeSync,
                     fieldsSnapshot.Select(Function(field)
                                               Return SilaManufacturingBatchService.BuildRawInsertStatement(connectionStringSync,
@@ -137,7 +137,7 @@ Partial Public Class FrmFatora
                                                                                                            field.Value,
                                                                                                            currentCultureSync)
                                           End Function).ToArray(), assignedOutputLineIDSync, snapshotSync)
-            Dim documentOwner As SilaManufacturingBatchDocument =
+            Dim documentOwner As VelratoManufacturingBatchDocument =
                     If(useAsyncIO, Await Task.Run(createDocument), createDocument())
             If ManufacturingBatchContextCurrent(currentContextIDSync, connectionStringSync, documentIDSync,
                                                 documentTypeSync) Then

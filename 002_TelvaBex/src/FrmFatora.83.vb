@@ -28,7 +28,7 @@ Partial Public Class FrmFatora
 
         ' Ask for an existing revision first, so a retry after an uncertain outcome finds the
         ' saved revision instead of creating a second one.
-        Dim result As VelratoManufacturingRevisionResult = Await Task.Run(Function() _
+        Dim result As SilaManufacturingRevisionResult = Await Task.Run(Function() _
             ConnControl.CreateManufacturingRevision(OBJ.SQLconn, invoice, sheet))
         If Not ManufacturingRevisionContextCurrent(connection, invoice, sheet, actor) Then Return
         ' Nothing was found, but an earlier create has an unknown outcome. Refuse rather than send
@@ -138,7 +138,7 @@ Partial Public Class FrmFatora
 
     Private Async Function CompleteManufacturingRevisionPresentationAsync(child As FrmFatora,
         connection As String, invoice As Long, sheet As Long,
-        actor As Long, known As VelratoManufacturingRevisionResult) As Task
+        actor As Long, known As SilaManufacturingRevisionResult) As Task
         If Not Await child.WaitForInvoiceInitialLoadAsync() Then
             Throw New InvalidOperationException("لم يكتمل تحميل نافذة المراجعة؛ هويتها محفوظة ولن تتكرر.")
         End If

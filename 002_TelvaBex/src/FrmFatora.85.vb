@@ -124,7 +124,7 @@ Partial Public Class FrmFatora
         End If
         If a5 Then Report.PaperKind = DevExpress.Drawing.Printing.DXPaperKind.A5
 
-        Dim printNumberFormat = SilaNumberFormat.Capture(readContext.Journal.ConnectionString)
+        Dim printNumberFormat = VelratoNumberFormat.Capture(readContext.Journal.ConnectionString)
         ' Each call receives the "n3" text set earlier as its last argument, so those earlier
         ' assignments must run first.
         Report.Parameters.Item("ProductsMaterialsTotal").Value = SilaNumberOutputOnly.Text(

@@ -335,7 +335,7 @@ Partial Public Class FrmFatora
                     "ليس لديك صلاحية تعديل مصروفات هذه الفاتورة.")
             End If
             Dim currentLines = _expenseEntry.CommitLines()
-            Dim currentAllocations As IDictionary(Of Long, SilaInvoiceExpenseAllocationInput)
+            Dim currentAllocations As IDictionary(Of Long, VelratoInvoiceExpenseAllocationInput)
             ' Allocation inputs are read from the grid only while it still shows the same invoice,
             ' document type and connection. Otherwise they are rebuilt from the session
             ' dictionaries, because the grid rows belong to another document.
@@ -348,12 +348,12 @@ Partial Public Class FrmFatora
                 ' no percentage key is not saved on this path.
                 currentAllocations = _expensePercentages.
                     ToDictionary(Function(pair) pair.Key,
-                        Function(pair) New SilaInvoiceExpenseAllocationInput With {
+                        Function(pair) New VelratoInvoiceExpenseAllocationInput With {
                             .Percent = pair.Value,
                             .ManualAmount = If(_expenseManualAmounts.ContainsKey(pair.Key),
                                 _expenseManualAmounts(pair.Key), CType(Nothing, Decimal?))})
             End If
-            Dim committedLines As List(Of SilaInvoiceExpenseLine) = Nothing
+            Dim committedLines As List(Of VelratoInvoiceExpenseLine) = Nothing
             Dim committedSnapshot = SaveExpenseDraftTransaction(
                 _expenseConnection,
                 _expenseInvoice,
@@ -395,11 +395,11 @@ Partial Public Class FrmFatora
         sheet As Long,
         formType As Integer,
         expectedSnapshot As String,
-        lines As IEnumerable(Of SilaInvoiceExpenseLine),
+        lines As IEnumerable(Of VelratoInvoiceExpenseLine),
         mode As SilaInvoiceExpenseAllocationMode,
-        expected As IEnumerable(Of SilaInvoiceExpenseLine),
-        inputs As IDictionary(Of Long, SilaInvoiceExpenseAllocationInput),
-        Optional ByRef committedLines As List(Of SilaInvoiceExpenseLine) = Nothing) As String
+        expected As IEnumerable(Of VelratoInvoiceExpenseLine),
+        inputs As IDictionary(Of Long, VelratoInvoiceExpenseAllocationInput),
+        Optional ByRef committedLines As List(Of VelratoInvoiceExpenseLine) = Nothing) As String
         ' An empty snapshot means the document was never fully read, so it is rejected as a
         ' concurrency failure rather than compared.
         If String.IsNullOrWhiteSpace(expectedSnapshot) Then
@@ -407,7 +407,7 @@ Partial Public Class FrmFatora
                 "انتظر اكتمال قراءة المستند أو أعد تحميله قبل حفظ المصاريف.")
         End If
         Dim committedSnapshot As String
-        Dim reloadedLines As List(Of SilaInvoiceExpenseLine)
+        Dim reloadedLines As List(Of VelratoInvoiceExpenseLine)
         Using connectionHandle = New SqlClient.SqlConnection(connection)
             connectionHandle.Open()
             Using tx = connectionHandle.BeginTransaction(IsolationLevel.Serializable)

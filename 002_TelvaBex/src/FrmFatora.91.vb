@@ -267,16 +267,16 @@ Partial Public Class FrmFatora
     End Function
 
 
-    Private Async Function AddItemEntryIdentityRowAsync(useAsyncWriter As Boolean, tableName As String, identityColumn As String, saveUser As Long) As Task(Of SilaIdentityInsertResult)
+    Private Async Function AddItemEntryIdentityRowAsync(useAsyncWriter As Boolean, tableName As String, identityColumn As String, saveUser As Long) As Task(Of VelratoIdentityInsertResult)
         EnsureInvoiceEntryCompanyCurrent()
         If Not useAsyncWriter Then
             Dim errorText = OBJ.AddFieldRow(tableName, New Dictionary(Of String, Object) From {{"SaveUser", saveUser}})
             ' On failure the identity is 0 and the error text is returned instead of throwing.
-            If Not String.IsNullOrWhiteSpace(errorText) Then Return New SilaIdentityInsertResult() With {.Identity = 0L, .ErrorMessage = errorText, .UsedAtomicIdentity = False}
+            If Not String.IsNullOrWhiteSpace(errorText) Then Return New VelratoIdentityInsertResult() With {.Identity = 0L, .ErrorMessage = errorText, .UsedAtomicIdentity = False}
 
             ' Without the asynchronous writer, the identity is read back as the highest value for
             ' this SaveUser and is flagged as not atomic.
-            Return New SilaIdentityInsertResult() With {.Identity = CLng(OBJ.GetMaxID(tableName, identityColumn, "WHERE SaveUser=" & saveUser)), .ErrorMessage = "", .UsedAtomicIdentity = False}
+            Return New VelratoIdentityInsertResult() With {.Identity = CLng(OBJ.GetMaxID(tableName, identityColumn, "WHERE SaveUser=" & saveUser)), .ErrorMessage = "", .UsedAtomicIdentity = False}
         End If
 
         Dim insertResult = Await OBJ.AddIdentityRowAsync(tableName, identityColumn, saveUser)

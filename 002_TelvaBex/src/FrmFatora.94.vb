@@ -9,7 +9,7 @@ Partial Public Class FrmFatora
     Private Async Function TryBeginTwoTripItemEntryAsync(
                                                          fields As IEnumerable(Of KeyValuePair(Of String, Object))) As Task(Of String)
 
-        Dim session As VelratoInvoiceLineEntrySession
+        Dim session As SilaInvoiceLineEntrySession
 
         ' Only one two-trip entry may be open at a time.
         If _twoTripEntry IsNot Nothing Then
@@ -32,7 +32,7 @@ Partial Public Class FrmFatora
             Return Nothing
         End If
 
-        Dim authority = VelratoInvoiceDraftTools.CaptureHeaderWriter(CType(OBJ.SQLconn.ConnectionString, String), originalHeader, CType(FormType_Number, Integer))
+        Dim authority = SilaInvoiceDraftTools.CaptureHeaderWriter(CType(OBJ.SQLconn.ConnectionString, String), originalHeader, CType(FormType_Number, Integer))
         Dim userNo As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber
         Dim validationParameters = New List(Of SqlClient.SqlParameter)
         Dim validationTableCount As Integer
@@ -104,7 +104,7 @@ Partial Public Class FrmFatora
                                                        history As VelratoUserHistoryBatchEntry,
                                                        Optional requiresStoreChange As Boolean = False) As Task(Of String)
 
-        Dim session As VelratoInvoiceLineEntrySession
+        Dim session As SilaInvoiceLineEntrySession
 
         If _twoTripEntry IsNot Nothing OrElse lineID <= 0 OrElse mutations Is Nothing OrElse mutations.Count = 0 Then
             Return Nothing
@@ -117,7 +117,7 @@ Partial Public Class FrmFatora
             Return Nothing
         End If
 
-        Dim authority = VelratoInvoiceDraftTools.CaptureHeaderWriter(CType(OBJ.SQLconn.ConnectionString, String), originalHeader, CType(FormType_Number, Integer))
+        Dim authority = SilaInvoiceDraftTools.CaptureHeaderWriter(CType(OBJ.SQLconn.ConnectionString, String), originalHeader, CType(FormType_Number, Integer))
         ' The store-change permission check is added only on request.
         If requiresStoreChange Then authority.RequireLineStoreChangePermission = True
         Dim userNo As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber

@@ -80,7 +80,7 @@ Partial Public Class FrmFatora
                                              SilaMarbleRuntime.CanViewSalePrices()
             ' Cost data needs finance access as well as the inventory cost permission.
             Dim canSeePrintCost As Boolean = canPrintFinance AndAlso SilaInventoryReportQueryPolicy.CanViewCosts()
-            Using snapshot As SilaMarbleInvoicePrintSnapshot = Await Task.Run(Function()
+            Using snapshot As VelratoMarbleInvoicePrintSnapshot = Await Task.Run(Function()
                                                                                   Return factoryService.CaptureInvoicePrintSnapshot(
                                                                                       printInvoiceID,
                                                                                       printDocumentType,
@@ -151,7 +151,7 @@ Partial Public Class FrmFatora
             ' invoice 125 give "3-125".
             reportHeader.QrText = printDocumentType.ToString(System.Globalization.CultureInfo.InvariantCulture) & "-" &
                                   printInvoiceID.ToString(System.Globalization.CultureInfo.InvariantCulture)
-            Dim numberFormatSnapshot = SilaNumberFormat.Capture(printConn)
+            Dim numberFormatSnapshot = VelratoNumberFormat.Capture(printConn)
             Dim printData As DataTable
             If useCommercial Then
                 printData = SilaMarbleReportProjection.CreateSafeTable(lines, mode, canSeeWages)

@@ -83,7 +83,7 @@ Partial Public Class FrmFatora
         _expenseHeightLayoutTimer = New Timer With {.Interval = TypeAheadBarcodeLimit}
         AddHandler _expenseHeightLayoutTimer.Tick, AddressOf InvoiceExpenseHeightLayoutSettled
         AddHandler GridControl1.MouseUp, AddressOf InvoiceMovementBlankMouseUp
-        AddHandler SilaScreenLayoutService.LayoutRestored, AddressOf InvoiceExpenseLayoutRestored
+        AddHandler VelratoScreenLayoutService.LayoutRestored, AddressOf InvoiceExpenseLayoutRestored
         AddHandler Disposed, AddressOf InvoiceExpensePresentationDisposed
 
         _expenseGridAllocationPopup = New DevExpress.XtraBars.PopupMenu(BarManager1)

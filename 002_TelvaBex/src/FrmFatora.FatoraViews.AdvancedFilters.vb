@@ -8,7 +8,7 @@ Partial Public Class FrmFatora
 #Region ""
 
     Private Function EditManufacturingEstimatedPrice(
-   output As VelratoManufacturingBatchOutput
+   output As SilaManufacturingBatchOutput
    ) As Boolean
 
         Const Caption As String = "السعر التقديري للوحدة"
@@ -419,7 +419,7 @@ ByVal fastEdit As Boolean)
         If _manufacturingBatchDocument Is Nothing Then Return Nothing
 
         Dim movements As DataTable = InvoiceMovementTable()
-        Dim outputs As List(Of VelratoManufacturingBatchOutput) =
+        Dim outputs As List(Of SilaManufacturingBatchOutput) =
             GetManufacturingBatchOutputs()
         Dim rawItems As New Dictionary(Of Long, String)
         If movements IsNot Nothing AndAlso
@@ -439,7 +439,7 @@ ByVal fastEdit As Boolean)
         For Each item As VelratoManufacturingBatchContribution In
             _manufacturingBatchDocument.Contributions
             ' When no output or raw line matches, the grid shows the numeric IDs instead of names.
-            Dim output As VelratoManufacturingBatchOutput =
+            Dim output As SilaManufacturingBatchOutput =
                 outputs.FirstOrDefault(Function(row) row.OutputLineID = item.OutputLineID)
             uiRows.Add(New VelratoManufacturingContributionUiRow With {
                 .Contribution = item,

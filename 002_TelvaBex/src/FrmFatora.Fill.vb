@@ -9,7 +9,7 @@ Partial Public Class FrmFatora
             Return
         End If
 
-        Await PrintMarbleAsync(If(e.Item Is BarMarblePrintInternal, VelratoMarblePrintMode.Internal, VelratoMarblePrintMode.Customer))
+        Await PrintMarbleAsync(If(e.Item Is BarMarblePrintInternal, SilaMarblePrintMode.Internal, SilaMarblePrintMode.Customer))
     End Sub
 
     ''' <summary>

@@ -9,7 +9,7 @@ Partial Public Class FrmFatora
                                               ByVal parentIDNumber As Long,
                                               ByVal parentItemID As Long,
                                               ByVal parentKmia As Decimal,
-                                              ByVal itemEntryUserHistory As List(Of SilaUserHistoryBatchEntry)) As Task(Of String)
+                                              ByVal itemEntryUserHistory As List(Of VelratoUserHistoryBatchEntry)) As Task(Of String)
         ' The flags are reset first, so the caller reads only the outcome of this call.
         _giftSyncTouchedRows = False
         _giftPlacementMoved = False

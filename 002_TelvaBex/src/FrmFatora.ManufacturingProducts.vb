@@ -56,7 +56,7 @@ Partial Public Class FrmFatora
         Dim readVersion = _manufacturingBatchReadVersion
         Dim documentSnapshot = ManufacturingBatchSnapshot
         Dim currentRows = GetManufacturingBatchOutputs()
-        Dim targetOutput As VelratoManufacturingBatchOutput =
+        Dim targetOutput As SilaManufacturingBatchOutput =
             If(e.Row Is Nothing, Nothing, currentRows.FirstOrDefault(Function(item) item.OutputLineID = e.Row.OutputLineID))
         Dim storeId = CLng(OBJ.ToDec(Me.StoreID.Text, Nothing))
         Dim changeMessage As Func(Of String, VelratoManufacturingBatchDocument) = Nothing

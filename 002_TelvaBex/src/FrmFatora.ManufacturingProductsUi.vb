@@ -38,7 +38,7 @@ Partial Public Class FrmFatora
         If _expenseHeightLayoutTimer IsNot Nothing Then _expenseHeightLayoutTimer.Dispose()
         ' The layout service event is shared, so it is unhooked here to stop the service from
         ' keeping this form reachable.
-        RemoveHandler SilaScreenLayoutService.LayoutRestored, AddressOf InvoiceExpenseLayoutRestored
+        RemoveHandler VelratoScreenLayoutService.LayoutRestored, AddressOf InvoiceExpenseLayoutRestored
         If _expenseEntry IsNot Nothing Then RemoveHandler _expenseEntry.ReadableHeightChanged, AddressOf InvoiceExpenseReadableHeightChanged
         If _expenseGridAllocationPopup IsNot Nothing Then _expenseGridAllocationPopup.Dispose()
     End Sub
@@ -132,8 +132,8 @@ Partial Public Class FrmFatora
         Return _manufacturingProductsUi.GetOutputs()
     End Function
 
-    Friend Function GetManufacturingBatchContributions() As List(Of SilaManufacturingBatchContribution)
-        If _manufacturingBatchDocument Is Nothing Then Return New List(Of SilaManufacturingBatchContribution)()
+    Friend Function GetManufacturingBatchContributions() As List(Of VelratoManufacturingBatchContribution)
+        If _manufacturingBatchDocument Is Nothing Then Return New List(Of VelratoManufacturingBatchContribution)()
         ' Returns a new list, so callers may change it without touching the document.
         Return _manufacturingBatchDocument.Contributions.ToList()
     End Function
@@ -178,7 +178,7 @@ Partial Public Class FrmFatora
         ' The page is created for every form type but shown only for type 14. Later state updates
         ' toggle it.
         _manufacturingProductsPage = New SilaManufacturingProductsPage() With {.PageVisible = CBool(FormType_Number = 14)}
-        _manufacturingProductsUi = New SilaManufacturingProductsGridUi() With {.Dock = DockStyle.Fill, .MutationAllowed = AddressOf ManufacturingBatchCanInteract, .MutationDeniedReason = AddressOf ManufacturingBatchEditBlockedReason}
+        _manufacturingProductsUi = New VelratoManufacturingProductsGridUi() With {.Dock = DockStyle.Fill, .MutationAllowed = AddressOf ManufacturingBatchCanInteract, .MutationDeniedReason = AddressOf ManufacturingBatchEditBlockedReason}
         _manufacturingProductsUi.ConfigureItemMenu = AddressOf ConfigureManufacturingItemMenu
         AddHandler _manufacturingProductsUi.ProductActionRequested, AddressOf ManufacturingProductActionRequested
         AddHandler _manufacturingProductsUi.AllocationModeChanged, AddressOf ManufacturingAllocationModeChanged

@@ -71,10 +71,10 @@ Partial Public Class FrmFatora
     Private _expenseHeightLayoutTimer As System.Windows.Forms.Timer
     Private _expenseMovementWidth As Integer
     Private _manufacturingProductsPage As XtraTabPage
-    Private _manufacturingProductsUi As SilaManufacturingProductsGridUi
+    Private _manufacturingProductsUi As VelratoManufacturingProductsGridUi
     Private _manufacturingSourcesPanel As System.Windows.Forms.FlowLayoutPanel
     Private _manufacturingFinancialContextBound As Boolean
-    Private _manufacturingBatchDocument As SilaManufacturingBatchDocument
+    Private _manufacturingBatchDocument As VelratoManufacturingBatchDocument
     Private _manufacturingBatchReadVersion As Integer
     Private _manufacturingBatchReadPending As Boolean
     Private _manufacturingBatchReadFailed As Boolean
@@ -120,7 +120,7 @@ Partial Public Class FrmFatora
     Private _manufacturingRevisionPublishedChild As Long
     Private _manufacturingEffectPendingRevision As String
     Private _manufacturingEffectPendingKnown As Boolean
-    Private _manufacturingEffectPendingResult As SilaInvoicePostingResult
+    Private _manufacturingEffectPendingResult As VelratoInvoicePostingResult
     Private _manufacturingEffectPendingSource As Long
     Private _manufacturingEffectPendingSheet As Long
     Private _manufacturingEffectPendingBook As Long
@@ -228,7 +228,7 @@ Partial Public Class FrmFatora
     Private _statusInvoiceID As Long
     Private _statusInvoiceSheet As Long
     Private _statusInvoiceReadFailed As Boolean
-    Private _stagedSalesPosting As SilaSalesInvoicePosting
+    Private _stagedSalesPosting As VelratoSalesInvoicePosting
     Private _salesReadStamp As String
     Private _salesReadInvoice As Long
     Private _salesReadSheet As Long
@@ -322,8 +322,8 @@ Partial Public Class FrmFatora
     Private _entryMarbleDimKey As String
     Private _entryRowNewRowAttempts As Integer
     Private Const ElasticDesignWidth As Integer = 1013
-    Private _elastic As SilaInvoiceElasticLayout
-    Private _elasticSpecs As List(Of SilaInvoiceElasticLayout.Spec)
+    Private _elastic As VelratoInvoiceElasticLayout
+    Private _elasticSpecs As List(Of VelratoInvoiceElasticLayout.Spec)
     Private _elasticReady As Boolean
     Private _elasticQueued As Boolean
     Private _elasticRunning As Boolean
@@ -597,7 +597,7 @@ Partial Public Class FrmFatora
     ''' </summary>
     Private _invoiceEntrySoundPlayer As WMPLib.WindowsMediaPlayer
     Private _cashierRowSelectionInProgress As Boolean
-    Private _itemImageViewLoader As SilaItemImageViewLoader
+    Private _itemImageViewLoader As VelratoItemImageViewLoader
     Private _invoiceItemImageRepository As DevExpress.XtraEditors.Repository.RepositoryItemPictureEdit
     ''' <summary>
     ''' FieldName of an unbound grid column. It must not match any column of the data source, or the
@@ -698,7 +698,7 @@ Partial Public Class FrmFatora
     Private _admLinkSavedEnterNo As Long
     Private _ewaaDispenseSheetApplied As Long
     Private _ewaaInvoiceShown As Long
-    Private _orderPathSnapshot As SilaFatoraOrderPathSnapshot
+    Private _orderPathSnapshot As VelratoFatoraOrderPathSnapshot
     Private _orderPathUpdatingUi As Boolean
     Private _orderPathRefreshQueued As Boolean
     Private _storeManagedOrderPath As Boolean

@@ -61,8 +61,8 @@ Partial Public Class FrmFatoraHaraka
         e.Menu.Items.Add(item)
     End Sub
 
-    Private Function SelectedManufacturingDemandInvoices() As List(Of SilaManufacturingDemandInvoiceKey)
-        Dim result As New List(Of SilaManufacturingDemandInvoiceKey)()
+    Private Function SelectedManufacturingDemandInvoices() As List(Of VelratoManufacturingDemandInvoiceKey)
+        Dim result As New List(Of VelratoManufacturingDemandInvoiceKey)()
         Dim selectedHandles() As Integer = GridView1.GetSelectedRows()
         For Each rowHandle As Integer In selectedHandles
             ' Negative handles are group rows, which have no data row.
@@ -76,7 +76,7 @@ Partial Public Class FrmFatoraHaraka
             ' from being read with local digit or group rules. Rows with the same keys are not
             ' merged here.
             If row IsNot Nothing AndAlso row.Table.Columns.Contains("FatoraID") AndAlso row.Table.Columns.Contains("DocumentType") AndAlso Not row.IsNull("FatoraID") AndAlso Not row.IsNull("DocumentType") AndAlso Long.TryParse(Convert.ToString(row("FatoraID"), Globalization.CultureInfo.InvariantCulture), Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, invoiceID) AndAlso invoiceID > 0 AndAlso Long.TryParse(Convert.ToString(row("DocumentType"), Globalization.CultureInfo.InvariantCulture), Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, documentType) AndAlso documentType > 0 Then
-                result.Add(New SilaManufacturingDemandInvoiceKey With {.DocumentType = documentType, .FatoraID = invoiceID})
+                result.Add(New VelratoManufacturingDemandInvoiceKey With {.DocumentType = documentType, .FatoraID = invoiceID})
             End If
         Next
         Return result
@@ -88,7 +88,7 @@ Partial Public Class FrmFatoraHaraka
         If Not SilaModuleAccessService.ManufacturingActivityAvailable() OrElse Not SilaManufacturingDemandService.CanCreate() Then Return
 
         Try
-            Dim invoices As List(Of SilaManufacturingDemandInvoiceKey) = SelectedManufacturingDemandInvoices()
+            Dim invoices As List(Of VelratoManufacturingDemandInvoiceKey) = SelectedManufacturingDemandInvoices()
             If invoices.Count = 0 Then
                 ' This goes to the Catch below, so the message appears in the shared error dialog.
                 Throw New InvalidOperationException("حدد فواتير مبيعات معتمدة أولاً.")
@@ -174,10 +174,10 @@ Partial Public Class FrmFatoraHaraka
         End If
 
         If _reportFooterPresenter Is Nothing Then
-            _reportFooterPresenter = New SilaInventoryReportFooterPresenter(GridView1, ReportStatisticsHost)
+            _reportFooterPresenter = New VelratoInventoryReportFooterPresenter(GridView1, ReportStatisticsHost)
             _reportFooterPresenter.Attach(colDocumentDateTime)
             Dim connectionString As String = TelvaBexModule.OBJ.SQLconn.ConnectionString
-            Dim reportNumbers As ISilaNumberCapture = SilaNumberFormat.Capture(connectionString)
+            Dim reportNumbers As ISilaNumberCapture = VelratoNumberFormat.Capture(connectionString)
             _reportFooterPresenter.ConfigureCapturedNumbers(reportNumbers, Function() TelvaBexModule.Obj.LCID = 1033)
             _reportNumberGrid = SilaNumberDisplayHooks.AttachGridCaptured(
                 Me,

@@ -63,10 +63,10 @@ Partial Public Class FrmFatoraHaraka
         End Get
     End Property
 
-    Private Function ColumnPlan() As SilaReportColumnPlan
+    Private Function ColumnPlan() As VelratoReportColumnPlan
         ' The plan is built once and cached. The version key and callbacks are read only on this
         ' first call, so a later change in SelectionActive does not reach the cached plan.
-        If _columnPlan Is Nothing Then _columnPlan = SilaReportColumnPlan.Attach(Me, GridView1, InvoiceMovementLayoutVersion, AddressOf InvoiceMovementColumnOrder, AddressOf InvoiceMovementDefaultsForOldLayout, AddressOf EnforceInvoiceMovementColumnRules, AddressOf InvoiceMovementPrintWeight)
+        If _columnPlan Is Nothing Then _columnPlan = VelratoReportColumnPlan.Attach(Me, GridView1, InvoiceMovementLayoutVersion, AddressOf InvoiceMovementColumnOrder, AddressOf InvoiceMovementDefaultsForOldLayout, AddressOf EnforceInvoiceMovementColumnRules, AddressOf InvoiceMovementPrintWeight)
         Return _columnPlan
     End Function
 
@@ -371,9 +371,9 @@ Partial Public Class FrmFatoraHaraka
         Return False
     End Function
 
-    Private Function BuildPrintFrame(ByVal company As SilaReportFrameCompany) As SilaReportFrameInfo
+    Private Function BuildPrintFrame(ByVal company As VelratoReportFrameCompany) As VelratoReportFrameInfo
         EnsureReportPresentation()
-        Dim frame As New SilaReportFrameInfo With {
+        Dim frame As New VelratoReportFrameInfo With {
             .Title = "تقرير حركة الفواتير",
             .BranchId = BranchID.Text,
             .PrintedBy = Convert.ToString(UserCaption),
@@ -392,7 +392,7 @@ Partial Public Class FrmFatoraHaraka
         Return frame
     End Function
 
-    Friend Function BuildPrintLink(Optional ByVal company As SilaReportFrameCompany = Nothing) As DevExpress.XtraPrinting.PrintableComponentLink
+    Friend Function BuildPrintLink(Optional ByVal company As VelratoReportFrameCompany = Nothing) As DevExpress.XtraPrinting.PrintableComponentLink
         ' Groups print collapsed no matter what is expanded on screen.
         GridView1.OptionsPrint.ExpandAllGroups = False
         Dim system As New DevExpress.XtraPrinting.PrintingSystem

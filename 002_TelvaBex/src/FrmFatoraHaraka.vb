@@ -76,7 +76,7 @@ Partial Public Class FrmFatoraHaraka
     ''' <summary>
     ''' Starts as Nothing until the form creates it.
     ''' </summary>
-    Private _reportFooterPresenter As SilaInventoryReportFooterPresenter
+    Private _reportFooterPresenter As VelratoInventoryReportFooterPresenter
     ''' <summary>
     ''' Held only as IDisposable, so code here can release it but needs a cast to reach anything
     ''' else it exposes.
@@ -104,6 +104,6 @@ Partial Public Class FrmFatoraHaraka
     ''' <summary>
     ''' Starts as Nothing until assigned.
     ''' </summary>
-    Private _columnPlan As SilaReportColumnPlan
+    Private _columnPlan As VelratoReportColumnPlan
 
 End Class

@@ -87,8 +87,8 @@ Public Class FrmFatoraMasrof
 
     End Sub
 
-    Private Function BuildPrintFrame() As SilaReportFrameInfo
-        Dim Frame = New SilaReportFrameInfo With {
+    Private Function BuildPrintFrame() As VelratoReportFrameInfo
+        Dim Frame = New VelratoReportFrameInfo With {
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now()
         }

@@ -14,7 +14,7 @@ Public Class FrmFatoraNisba
     Private SkipEvent As Object = False
 
     Public Property ExpectedPercentageSnapshot As String
-    Private _percentageSession As VelratoInvoicePercentageSession
+    Private _percentageSession As SilaInvoicePercentageSession
 
     ''' <summary>
     ''' False whenever the dialog is in review mode, because no session is opened then.
@@ -81,7 +81,7 @@ Public Class FrmFatoraNisba
         Dim currentTotal As Decimal
         Dim editable As Boolean
         ' The review data is read first, so an invoice that cannot be edited can still be shown.
-        Dim rows = VelratoInvoicePercentageSession.ReadForReview(OBJ.SQLconn.ConnectionString, invoice, TempDocumentType, currentTotal, editable)
+        Dim rows = SilaInvoicePercentageSession.ReadForReview(OBJ.SQLconn.ConnectionString, invoice, TempDocumentType, currentTotal, editable)
         TempFatoraID = invoice
         TempCurrFatoraAlsafy = currentTotal
         FatoraID.Text = invoice.ToString()
@@ -93,7 +93,7 @@ Public Class FrmFatoraNisba
         ' opened for review. A refused open falls back to review.
         If editable AndAlso Not OpenedForReview Then
             Try
-                _percentageSession = VelratoInvoicePercentageSession.Open(OBJ.SQLconn.ConnectionString, invoice, TempDocumentType, CInt(TempFormType_Number), Nothing)
+                _percentageSession = SilaInvoicePercentageSession.Open(OBJ.SQLconn.ConnectionString, invoice, TempDocumentType, CInt(TempFormType_Number), Nothing)
                 ' Once a session is open, its net amount replaces the one read for review.
                 TempCurrFatoraAlsafy = _percentageSession.NetAmount
             Catch ex As UnauthorizedAccessException
@@ -159,7 +159,7 @@ Public Class FrmFatoraNisba
             Else
                 ' The expected snapshot is passed only on this first open. Sessions opened while
                 ' navigating pass Nothing.
-                _percentageSession = VelratoInvoicePercentageSession.Open(OBJ.SQLconn.ConnectionString, TempFatoraID, TempDocumentType, CInt(TempFormType_Number), ExpectedPercentageSnapshot)
+                _percentageSession = SilaInvoicePercentageSession.Open(OBJ.SQLconn.ConnectionString, TempFatoraID, TempDocumentType, CInt(TempFormType_Number), ExpectedPercentageSnapshot)
                 DocumentType.Text = _percentageSession.Sheet.ToString()
                 FatoraID.Text = _percentageSession.Invoice.ToString()
                 TempCurrFatoraAlsafy = _percentageSession.NetAmount

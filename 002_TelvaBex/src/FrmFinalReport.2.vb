@@ -22,7 +22,7 @@ Partial Public Class FrmFinalReport
     Private Sub DisplayFinalAccountStatements(
         result As SilaFinalAccountsResult,
         context As SilaFinalAccountsOutputContext,
-        resultNumberSnapshot As SilaNumberFormat.Snapshot)
+        resultNumberSnapshot As VelratoNumberFormat.Snapshot)
 
         _statementContext = context
         ' "n3" is used only when the snapshot resolves no amount format. The same string is kept

@@ -247,7 +247,7 @@ Partial Public Class FrmFinalReport
         ' The period must pass the readiness check, which requires an approved package matching
         ' the current entries. On failure the statements screen is opened so the user can prepare
         ' and approve the package.
-        Dim statusResult As VelratoFinancialOperationResult = VelratoFinancialStatementsService.ValidateTarheelReady(periodID)
+        Dim statusResult As SilaFinancialOperationResult = VelratoFinancialStatementsService.ValidateTarheelReady(periodID)
         If Not statusResult.Success Then
             XtraMessageBox.Show(statusResult.Message & vbCrLf & "يجب اعتماد حزمة مطابقة لبصمة القيود الحالية قبل ترحيل الأرصدة.", "الترحيل", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             OpenFinancialStatementsForTarheel(periodDate, periodToDate)
@@ -529,7 +529,7 @@ WHERE ISNULL(Del,0)<>1"
             ' Using disposes the wizard once the modal dialog closes.
             Using closeWizard As New FrmFiscalYearClosingWizard() With {
                 .InitialPeriodID = initialPeriodID,
-                .InitialMode = VelratoFiscalYearClosingMode.SeparateDatabase
+                .InitialMode = SilaFiscalYearClosingMode.SeparateDatabase
             }
                 closeWizard.ShowDialog(Me)
             End Using

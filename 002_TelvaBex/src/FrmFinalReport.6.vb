@@ -52,14 +52,14 @@ Partial Public Class FrmFinalReport
             ' are not touched from inside Task.Run.
             Dim StatusTashgeel As Boolean = PageTashgeel.PageVisible 'ظهور زر الترحيل
 
-            Dim numberFormatSnapshot As SilaNumberFormat.Snapshot = Nothing
+            Dim numberFormatSnapshot As VelratoNumberFormat.Snapshot = Nothing
             ' The task uses its own SilaDataAccess with a copied connection string.
             ' numberFormatSnapshot is assigned inside the task and read only after the Await.
             Dim ds = Await System.Threading.Tasks.Task.Run(Function() As SilaFinalAccountsResult
                                                                Dim db As New SilaDataAccess
                                                                db.SQLconn.ConnectionString = OBJ.SQLconn.ConnectionString
                                                                ' Freeze the number precision used for the loaded data.
-                                                               numberFormatSnapshot = SilaNumberFormat.Capture(db.SQLconn.ConnectionString)
+                                                               numberFormatSnapshot = VelratoNumberFormat.Capture(db.SQLconn.ConnectionString)
                                                                ' The stock refresh must run before Load so the
                                                                ' statements use the updated valuation.
                                                                PrepareFinalAccountBalances(db, RefreshBalances = DialogResult.Yes)

@@ -47,7 +47,7 @@ Partial Public Class FrmFinalReport
     ''' <summary>
     ''' These fields hold per-instance state and start as Nothing or False on a new form.
     ''' </summary>
-    Private _statementContext As VelratoFinalAccountsOutputContext
+    Private _statementContext As SilaFinalAccountsOutputContext
     Private _statementAmountFormat As String
     Private _hasStatementResults As Boolean
     ''' <summary>
@@ -62,7 +62,7 @@ Partial Public Class FrmFinalReport
     ''' </summary>
     Dim IsItemUpdated = False
 
-    Private _shell As VelratoReportShellBinder
+    Private _shell As SilaReportShellBinder
     ''' <summary>
     ''' This is ReadOnly and initialised at declaration, so it is never Nothing and always refers to
     ''' the same list. Items can still be added or removed.

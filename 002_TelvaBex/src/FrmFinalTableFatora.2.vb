@@ -45,7 +45,7 @@ Partial Public Class FrmFinalTableFatora
     ''' longer current, so a stale or partial figure never prints.
     ''' </summary>
     Private Sub ApplyFinalBranchBalanceOutputPolicy(report As DevExpress.XtraReports.UI.XtraReport,
-                                                    balance As VelratoScopedAccountBalanceResult,
+                                                    balance As SilaScopedAccountBalanceResult,
                                                     currencyName As String)
         If balance Is Nothing OrElse
            Not balance.IsComplete OrElse

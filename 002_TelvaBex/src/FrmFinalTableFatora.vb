@@ -80,7 +80,7 @@ Partial Public Class FrmFinalTableFatora
     ''' <summary>
     ''' Stays Nothing until assigned, so code reading it must allow for no result yet.
     ''' </summary>
-    Private _finalBranchBalance As VelratoScopedAccountBalanceResult
+    Private _finalBranchBalance As SilaScopedAccountBalanceResult
     ''' <summary>
     ''' Nullable, so a missing value stays distinct from a balance of zero.
     ''' </summary>

@@ -16,7 +16,7 @@ Partial Class FrmFinancialStatementSetup
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FrmFinancialStatementSetup))
         Me.TabSetup = New DevExpress.XtraTab.XtraTabControl()
-        Me.SaveStatus = New VelratoSaveStatusBar()
+        Me.SaveStatus = New SilaSaveStatusBar()
         Me.PagePeriods = New DevExpress.XtraTab.XtraTabPage()
         Me.GridPeriods = New DevExpress.XtraGrid.GridControl()
         Me.ViewPeriods = New DevExpress.XtraGrid.Views.Grid.GridView()
@@ -523,5 +523,5 @@ Partial Class FrmFinancialStatementSetup
     Friend WithEvents NoteActions As DevExpress.XtraEditors.PanelControl
     Friend WithEvents BtnSaveNote As DevExpress.XtraEditors.SimpleButton
 
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
 End Class

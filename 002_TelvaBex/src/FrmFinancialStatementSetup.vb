@@ -32,7 +32,7 @@ Public Class FrmFinancialStatementSetup
     End Class
 
     Private Class ProfileItem
-        Public Property Code As VelratoFinancialReportingProfile
+        Public Property Code As SilaFinancialReportingProfile
         Public Property Caption As String
 
         Public Overrides Function ToString() As String
@@ -41,7 +41,7 @@ Public Class FrmFinancialStatementSetup
     End Class
 
     Private Class KindItem
-        Public Property Code As VelratoFinancialPeriodKind
+        Public Property Code As SilaFinancialPeriodKind
         Public Property Caption As String
 
         Public Overrides Function ToString() As String
@@ -187,12 +187,12 @@ Public Class FrmFinancialStatementSetup
     Private Sub FillLists()
         PeriodKind.Properties.Items.Clear()
         PeriodKind.Properties.Items.AddRange(New Object() {
-            New KindItem With {.Code = VelratoFinancialPeriodKind.Annual, .Caption = "سنوية"},
-            New KindItem With {.Code = VelratoFinancialPeriodKind.Interim, .Caption = "مؤقتة"}
+            New KindItem With {.Code = SilaFinancialPeriodKind.Annual, .Caption = "سنوية"},
+            New KindItem With {.Code = SilaFinancialPeriodKind.Interim, .Caption = "مؤقتة"}
         })
 
         PeriodProfile.Properties.Items.Clear()
-        For Each item As VelratoFinancialReportingProfile In [Enum].GetValues(GetType(VelratoFinancialReportingProfile))
+        For Each item As SilaFinancialReportingProfile In [Enum].GetValues(GetType(SilaFinancialReportingProfile))
             PeriodProfile.Properties.Items.Add(New ProfileItem With {
                 .Code = item,
                 .Caption = VelratoFinancialStatementsSchemaService.ProfileCaption(item)
@@ -359,8 +359,8 @@ Public Class FrmFinancialStatementSetup
             PeriodName.Text = Convert.ToString(ViewPeriods.GetRowCellValue(ViewPeriods.FocusedRowHandle, "PeriodName"))
             PeriodFrom.EditValue = ViewPeriods.GetRowCellValue(ViewPeriods.FocusedRowHandle, "FromDate")
             PeriodTo.EditValue = ViewPeriods.GetRowCellValue(ViewPeriods.FocusedRowHandle, "ToDate")
-            SelectKind(CType(Convert.ToInt32(ViewPeriods.GetRowCellValue(ViewPeriods.FocusedRowHandle, "PeriodKind")), VelratoFinancialPeriodKind))
-            SelectProfile(CType(Convert.ToInt32(ViewPeriods.GetRowCellValue(ViewPeriods.FocusedRowHandle, "FrameworkCode")), VelratoFinancialReportingProfile))
+            SelectKind(CType(Convert.ToInt32(ViewPeriods.GetRowCellValue(ViewPeriods.FocusedRowHandle, "PeriodKind")), SilaFinancialPeriodKind))
+            SelectProfile(CType(Convert.ToInt32(ViewPeriods.GetRowCellValue(ViewPeriods.FocusedRowHandle, "FrameworkCode")), SilaFinancialReportingProfile))
             SelectScale(Convert.ToDecimal(ViewPeriods.GetRowCellValue(ViewPeriods.FocusedRowHandle, "DisplayScale")))
             FirstPeriod.Checked = Convert.ToBoolean(ViewPeriods.GetRowCellValue(ViewPeriods.FocusedRowHandle, "IsFirstOperatingPeriod"))
         End Using
@@ -383,7 +383,7 @@ Public Class FrmFinancialStatementSetup
             ' Defaults to the whole current calendar year.
             PeriodFrom.EditValue = New Date(Date.Today.Year, 1, 1)
             PeriodTo.EditValue = New Date(Date.Today.Year, 12, 31)
-            SelectKind(VelratoFinancialPeriodKind.Interim)
+            SelectKind(SilaFinancialPeriodKind.Interim)
             SelectProfile(VelratoFinancialStatementsSchemaService.DefaultProfile(CDate(PeriodFrom.EditValue), False))
             SelectScale(1D)
             FirstPeriod.Checked = False
@@ -578,7 +578,7 @@ Public Class FrmFinancialStatementSetup
         If profile Is Nothing Then
             Dim row = VelratoFinancialStatementsSchemaService.GetPeriod(notesPeriodID, Nothing)
             If row Is Nothing Then Return
-            profile = New ProfileItem With {.Code = CType(Convert.ToInt32(row("FrameworkCode")), VelratoFinancialReportingProfile)}
+            profile = New ProfileItem With {.Code = CType(Convert.ToInt32(row("FrameworkCode")), SilaFinancialReportingProfile)}
         End If
 
         _notes = VelratoFinancialStatementsSchemaService.LoadPeriodNotes(notesPeriodID, profile.Code, Nothing)
@@ -672,7 +672,7 @@ Public Class FrmFinancialStatementSetup
     ''' Unlike SelectScale there is no fallback: an unmatched value leaves the previous selection in
     ''' place.
     ''' </summary>
-    Private Sub SelectKind(value As VelratoFinancialPeriodKind)
+    Private Sub SelectKind(value As SilaFinancialPeriodKind)
         For i = 0 To PeriodKind.Properties.Items.Count - 1
             Dim item = TryCast(PeriodKind.Properties.Items(i), KindItem)
             If item IsNot Nothing AndAlso item.Code = value Then
@@ -685,7 +685,7 @@ Public Class FrmFinancialStatementSetup
     ''' <summary>
     ''' No fallback: an unmatched profile keeps whatever was selected before.
     ''' </summary>
-    Private Sub SelectProfile(value As VelratoFinancialReportingProfile)
+    Private Sub SelectProfile(value As SilaFinancialReportingProfile)
         For i = 0 To PeriodProfile.Properties.Items.Count - 1
             Dim item = TryCast(PeriodProfile.Properties.Items(i), ProfileItem)
             If item IsNot Nothing AndAlso item.Code = value Then

@@ -8,7 +8,7 @@ Partial Public Class FrmFinancialStatements
     Private Async Sub BtnFiscalYearClose_Click(sender As Object, e As EventArgs) Handles BtnFiscalYearClose.Click
         Using wizard As New FrmFiscalYearClosingWizard() With {
             .InitialPeriodID = CurrentPeriodID(),
-            .InitialMode = VelratoFiscalYearClosingMode.SeparateDatabase
+            .InitialMode = SilaFiscalYearClosingMode.SeparateDatabase
         }
             If wizard.ShowDialog(Me) = DialogResult.OK Then
                 Await ReloadPeriodsAsync(0)

@@ -112,7 +112,7 @@ Partial Public Class FrmFinancialStatements
     ''' Only the reference is ReadOnly. The list instance can never be replaced, but its contents
     ''' can still be cleared and refilled, so resetting plans means emptying this same list.
     ''' </summary>
-    Private ReadOnly _columnPlans As New List(Of SilaReportColumnPlan)
+    Private ReadOnly _columnPlans As New List(Of VelratoReportColumnPlan)
     ''' <summary>
     ''' These flags start False and keep their last value until reassigned.
     ''' </summary>

@@ -44,7 +44,7 @@ Partial Public Class FrmFinancialVoucher
     Public Property SelectedFinancialTxnID As Long
     Friend Property PresetMainAccountID As Long
     Friend Property PresetMainAccountName As String
-    Friend Property ReminderTarget As SilaReminderItem
+    Friend Property ReminderTarget As VelratoReminderItem
     Friend ReadOnly Property ReminderReadRecorded As Boolean
         Get
             Return _reminderReadRecorded

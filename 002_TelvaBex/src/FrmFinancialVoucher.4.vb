@@ -34,9 +34,9 @@ Partial Public Class FrmFinancialVoucher
         End Get
     End Property
 
-    Private ReadOnly Property Rights As VelratoFinancialTxnRights
+    Private ReadOnly Property Rights As SilaFinancialTxnRights
         Get
-            If _rights Is Nothing Then _rights = New VelratoFinancialTxnRights()
+            If _rights Is Nothing Then _rights = New SilaFinancialTxnRights()
             Return _rights
         End Get
     End Property
@@ -113,8 +113,8 @@ Partial Public Class FrmFinancialVoucher
         End Try
     End Sub
 
-    Private Function QuickActionContext(treeId As Long, treeName As String) As VelratoAccountQuickActionContext
-        Dim context As New VelratoAccountQuickActionContext With {.TreeID = treeId, .TreeName = treeName, .Owner = Me}
+    Private Function QuickActionContext(treeId As Long, treeName As String) As SilaAccountQuickActionContext
+        Dim context As New SilaAccountQuickActionContext With {.TreeID = treeId, .TreeName = treeName, .Owner = Me}
         ' The currency is sent only when it is licensed and one is selected. Otherwise the base
         ' currency ID is used and no name is given.
         If _currencyLicensed AndAlso CurrencyEditor.EditValue IsNot Nothing AndAlso Not IsDBNull(CurrencyEditor.EditValue) Then
@@ -130,7 +130,7 @@ Partial Public Class FrmFinancialVoucher
         Try
             ' Session rights load only while _rights is still Nothing. Any earlier read through
             ' Rights would leave the default object in place instead.
-            If _rights Is Nothing Then _rights = VelratoFinancialTxnRights.FromCurrentSession()
+            If _rights Is Nothing Then _rights = SilaFinancialTxnRights.FromCurrentSession()
             If Not Rights.Access Then
                 Throw New UnauthorizedAccessException("ليس لديك ترخيص أو صلاحية «سند مالي».")
             End If

@@ -184,11 +184,11 @@ Partial Public Class FrmFinancialVoucher
 
 #Region "Header data (main account + currency from the separate widget)"
 
-    Private Function BuildDraft() As VelratoFinancialTxnDraft
-        Dim draft As New VelratoFinancialTxnDraft With {
+    Private Function BuildDraft() As SilaFinancialTxnDraft
+        Dim draft As New SilaFinancialTxnDraft With {
             .DocumentClassification = If(VelratoDocumentClassification.LabelEnabled() _
                                          , ClassificationEditor.Level _
-                                         , CType(Nothing, VelratoDocumentClassificationLevel?))
+                                         , CType(Nothing, SilaDocumentClassificationLevel?))
         }
         draft.SheetID = SelectedSheetId()
         draft.FinancialTxnID = _txnId
@@ -267,7 +267,7 @@ Partial Public Class FrmFinancialVoucher
     ' أو مبلغ، ويُزال خلاف ذلك؛ ثم يُحدَّث نص الإجماليات.
     Private Sub RefreshHeaderRow()
         ' Totals come from the same draft that would be saved, so blank lines are excluded.
-        Dim totals As VelratoFinancialTxnTotals = VelratoFinancialTxnService.ComputeTotals(BuildDraft())
+        Dim totals As SilaFinancialTxnTotals = VelratoFinancialTxnService.ComputeTotals(BuildDraft())
         Dim existing As DataRow = _lines.Rows.Cast(Of DataRow)().FirstOrDefault(Function(r) IsHeaderRow(r))
         ' The header row exists only while there is a main account or a positive debit or credit
         ' total.
@@ -298,7 +298,7 @@ Partial Public Class FrmFinancialVoucher
         TotalsLabel.Text = TotalsText(totals)
     End Sub
 
-    Friend Shared Function TotalsText(ByVal totals As VelratoFinancialTxnTotals) As String
+    Friend Shared Function TotalsText(ByVal totals As SilaFinancialTxnTotals) As String
         ' Three decimals with invariant grouping. For example, 1234.5 is shown as "1,234.500".
         Dim fmt = Function(value As Decimal) value.ToString("#,##0.000", CultureInfo.InvariantCulture)
         Return "إجمالي الخارج من الحساب الرئيسي: " & fmt(totals.Debit) &

@@ -30,7 +30,7 @@ Partial Public Class FrmFinancialVoucher
         Dim canManage As Boolean
         ' If rights cannot be read, the management entry is simply hidden.
         Try
-            canManage = VelratoAccountTxnRights.FromCurrentSession().CanManageCategories
+            canManage = SilaAccountTxnRights.FromCurrentSession().CanManageCategories
         Catch
             canManage = False
         End Try
@@ -313,7 +313,7 @@ Partial Public Class FrmFinancialVoucher
     Private Sub NewDocument()
         '-- flush any pending classification, then reset it to normal for the new document
         ClassificationEditor.FlushPending()
-        ClassificationEditor.Level = VelratoDocumentClassificationLevel.Normal
+        ClassificationEditor.Level = SilaDocumentClassificationLevel.Normal
         _loading = True
         Try
             _txnId = 0
@@ -356,7 +356,7 @@ Partial Public Class FrmFinancialVoucher
     Friend Function LoadDocument(ByVal financialTxnId As Long) As Boolean
         ' Nothing is returned both when the voucher is not in the selected book and when the user
         ' may not open it.
-        Dim draft As VelratoFinancialTxnDraft = VelratoFinancialTxnService.Load(ConnectionString, SelectedSheetId(), financialTxnId)
+        Dim draft As SilaFinancialTxnDraft = VelratoFinancialTxnService.Load(ConnectionString, SelectedSheetId(), financialTxnId)
         If draft Is Nothing Then
             StatusLabel.Text = "السند غير موجود في هذا الدفتر أو ليست لديك صلاحية فتحه."
             Return False
@@ -387,7 +387,7 @@ Partial Public Class FrmFinancialVoucher
         End Try
     End Sub
 
-    Friend Sub BindDraft(ByVal draft As VelratoFinancialTxnDraft)
+    Friend Sub BindDraft(ByVal draft As SilaFinancialTxnDraft)
         ClassificationEditor.FlushPending()
         _loading = True
         Try

@@ -105,7 +105,7 @@ Partial Public Class FrmFinancialVoucher
         Handles Me.Shown
 
         VelratoDocumentHistory.Attach(Me, Commands, Function() SelectedSheetId(), Function() _txnId,
-                                   Function() "سند مالي", VelratoDocumentHistoryStamps.FinancialVoucher,
+                                   Function() "سند مالي", SilaDocumentHistoryStamps.FinancialVoucher,
                                    DocumentNoEditor)
     End Sub
 

@@ -93,7 +93,7 @@ Partial Public Class FrmFinancialVoucher
     Friend WithEvents DeletedDocumentLable As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents DonDocumentLable As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents BtnWaithigEsalMesg As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents ClassificationEditor As SilaDocumentClassificationEditor
+    Friend WithEvents ClassificationEditor As VelratoDocumentClassificationEditor
 
     Private _referenceRefused As Boolean
 

@@ -3,7 +3,7 @@ Partial Public Class FrmFiscalYearClosingWizard
 
     ' ملخص 
 
-    Public Property InitialMode As VelratoFiscalYearClosingMode
+    Public Property InitialMode As SilaFiscalYearClosingMode
     Public Property InitialPeriodID As Long
 
     Private Sub FrmFiscalYearClosingWizard_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -25,12 +25,12 @@ Partial Public Class FrmFiscalYearClosingWizard
         ' used when it is requested or when SeparateDatabase may not be executed. Any other
         ' initial mode falls back to SeparateDatabase.
         _currentMode = CType(
-            If(InitialMode = VelratoFiscalYearClosingMode.SeparateDatabase,
-               VelratoFiscalYearClosingMode.SeparateDatabase,
-               If(InitialMode = VelratoFiscalYearClosingMode.ZeroOnly OrElse Not HasExecutePermission(VelratoFiscalYearClosingMode.SeparateDatabase),
-                  VelratoFiscalYearClosingMode.ZeroOnly,
-                  VelratoFiscalYearClosingMode.SeparateDatabase)),
-            VelratoFiscalYearClosingMode)
+            If(InitialMode = SilaFiscalYearClosingMode.SeparateDatabase,
+               SilaFiscalYearClosingMode.SeparateDatabase,
+               If(InitialMode = SilaFiscalYearClosingMode.ZeroOnly OrElse Not HasExecutePermission(SilaFiscalYearClosingMode.SeparateDatabase),
+                  SilaFiscalYearClosingMode.ZeroOnly,
+                  SilaFiscalYearClosingMode.SeparateDatabase)),
+            SilaFiscalYearClosingMode)
         SetSelectedMode(_currentMode)
 
         BtnReopenArchive.Enabled = VelratoFinancialStatementsSchemaService.HasPermission("AllowReopenFiscalYear", Nothing)
@@ -88,7 +88,7 @@ Partial Public Class FrmFiscalYearClosingWizard
         Return _autoPeriodID
     End Function
 
-    Private Function CurrentMode() As VelratoFiscalYearClosingMode
+    Private Function CurrentMode() As SilaFiscalYearClosingMode
         Return _currentMode
     End Function
 
@@ -96,12 +96,12 @@ Partial Public Class FrmFiscalYearClosingWizard
                                   Optional overrideReason As String = "",
                                   Optional acceptFallback As Boolean = False,
                                   Optional allowBackupOverride As Boolean = False,
-                                  Optional backupPreparation As VelratoFiscalYearBackupPreparationResult = Nothing) As VelratoFiscalYearClosingRequest
-        Return New VelratoFiscalYearClosingRequest With {
+                                  Optional backupPreparation As SilaFiscalYearBackupPreparationResult = Nothing) As SilaFiscalYearClosingRequest
+        Return New SilaFiscalYearClosingRequest With {
             .PeriodID = CurrentPeriodID(),
             .Mode = CurrentMode(),
             .OpeningMode = CurrentOpeningMode(),
-            .CreateArchiveClosingJournal = (CurrentMode() = VelratoFiscalYearClosingMode.SeparateDatabase AndAlso CreateArchiveClosingJournal.Checked),
+            .CreateArchiveClosingJournal = (CurrentMode() = SilaFiscalYearClosingMode.SeparateDatabase AndAlso CreateArchiveClosingJournal.Checked),
             .ArchiveDatabaseName = ArchiveDatabaseName.Text.Trim(),
             .ArchiveCompanyName = ArchiveCompanyName.Text.Trim(),
             .OldPeriodName = OldPeriodName.Text.Trim(),
@@ -119,13 +119,13 @@ Partial Public Class FrmFiscalYearClosingWizard
         }
     End Function
 
-    Private Function CurrentOpeningMode() As VelratoFiscalYearOpeningMode
+    Private Function CurrentOpeningMode() As SilaFiscalYearOpeningMode
         ' If more than one button is checked, direct opening takes precedence, then journal only.
         ' Unspecified is returned when none is checked.
-        If SelectDirectOpening.Checked Then Return VelratoFiscalYearOpeningMode.LegacyCardBalances
-        If SelectOpeningJournal.Checked Then Return VelratoFiscalYearOpeningMode.OpeningJournalOnly
-        If SelectOpeningJournalInventory.Checked Then Return VelratoFiscalYearOpeningMode.OpeningJournalAndInventory
-        Return VelratoFiscalYearOpeningMode.Unspecified
+        If SelectDirectOpening.Checked Then Return SilaFiscalYearOpeningMode.LegacyCardBalances
+        If SelectOpeningJournal.Checked Then Return SilaFiscalYearOpeningMode.OpeningJournalOnly
+        If SelectOpeningJournalInventory.Checked Then Return SilaFiscalYearOpeningMode.OpeningJournalAndInventory
+        Return SilaFiscalYearOpeningMode.Unspecified
     End Function
 
     Private Sub RequestAnalysis(Optional immediate As Boolean = False)

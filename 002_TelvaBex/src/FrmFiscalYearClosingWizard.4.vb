@@ -13,7 +13,7 @@ Partial Public Class FrmFiscalYearClosingWizard
     ''' Runs when an analysis finishes. The analysis and its serial are recorded first, so
     ''' UpdateExecuteEnabled and CountSteps below read the new result.
     ''' </summary>
-    Private Sub ApplyAnalysis(result As SilaFiscalYearClosingAnalysisResult, serial As Integer)
+    Private Sub ApplyAnalysis(result As VelratoFiscalYearClosingAnalysisResult, serial As Integer)
         _analysis = result
         _analyzedSerial = serial
         _analyzing = False
@@ -73,7 +73,7 @@ Partial Public Class FrmFiscalYearClosingWizard
         _analysis = Nothing
         _analyzing = False
 
-        Dim failure As DataTable = SilaFiscalYearClosingAnalysisResult.CreateStepsTable()
+        Dim failure As DataTable = VelratoFiscalYearClosingAnalysisResult.CreateStepsTable()
         failure.Rows.Add("TECHNICAL_FAILURE", "فحص الإقفال", "فشل تقني", True, 2, False,
                          SilaFiscalYearOpeningModeText.NormalizeHistoricalText(ex.Message))
         GridSteps.DataSource = failure
@@ -397,12 +397,12 @@ Partial Public Class FrmFiscalYearClosingWizard
             If input.ShowDialog(Me) <> Windows.Forms.DialogResult.OK Then Return
             ' Resume runs on the UI thread. It passes markWizardCompleted as False, so a resumed
             ' run does not lock the wizard.
-            Dim result As SilaFiscalYearClosingResult = SilaFiscalYearClosingService.Resume(input.RolloverID)
+            Dim result As VelratoFiscalYearClosingResult = SilaFiscalYearClosingService.Resume(input.RolloverID)
             ShowClosingResult(result, "استكمال العملية", False)
         End Using
     End Sub
 
-    Private Sub ShowClosingResult(result As SilaFiscalYearClosingResult, actionCaption As String,
+    Private Sub ShowClosingResult(result As VelratoFiscalYearClosingResult, actionCaption As String,
                                   Optional markWizardCompleted As Boolean = False)
         If result Is Nothing Then
             ShowTechnicalFailure(actionCaption, "لم ترجع الخدمة نتيجة للعملية.")
@@ -424,7 +424,7 @@ Partial Public Class FrmFiscalYearClosingWizard
             End If
             If Not hasPersistedBlocker Then
                 If steps Is Nothing OrElse steps.Columns.Count = 0 Then _
-                    steps = SilaFiscalYearClosingAnalysisResult.CreateStepsTable()
+                    steps = VelratoFiscalYearClosingAnalysisResult.CreateStepsTable()
                 steps.Rows.Add("EXECUTION_FAILURE", actionCaption, "فشل التنفيذ", True, 2, False, message)
             End If
         End If
@@ -452,7 +452,7 @@ Partial Public Class FrmFiscalYearClosingWizard
 
     Private Sub ShowTechnicalFailure(actionCaption As String, details As String)
         Dim message As String = SilaFiscalYearOpeningModeText.NormalizeHistoricalText(details)
-        Dim failure As DataTable = SilaFiscalYearClosingAnalysisResult.CreateStepsTable()
+        Dim failure As DataTable = VelratoFiscalYearClosingAnalysisResult.CreateStepsTable()
         failure.Rows.Add("TECHNICAL_FAILURE", actionCaption, "فشل تقني", True, 2, False, message)
         GridSteps.DataSource = failure
         ' The summary is set directly because the grid now holds only this failure row, not

@@ -96,7 +96,7 @@ Partial Public Class FrmFiscalYearClosingWizard
 
     End Sub
 
-    Private Async Function ExecuteModeAsync(ByVal mode As VelratoFiscalYearClosingMode) As Task
+    Private Async Function ExecuteModeAsync(ByVal mode As SilaFiscalYearClosingMode) As Task
 
         If _executing Then Exit Function
 
@@ -118,7 +118,7 @@ Partial Public Class FrmFiscalYearClosingWizard
 
     End Function
 
-    Private Async Function ExecuteCoreAsync(ByVal mode As VelratoFiscalYearClosingMode) As Task
+    Private Async Function ExecuteCoreAsync(ByVal mode As SilaFiscalYearClosingMode) As Task
         ' Execution always re-analyses the current inputs. A Nothing _analysis means the check
         ' failed, so nothing runs.
         Await RunFreshAnalysisAsync()
@@ -145,7 +145,7 @@ Partial Public Class FrmFiscalYearClosingWizard
                                 "تعذر تنفيذ " & CurrentModeText(), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Function
         End If
-        Dim backupPreparation As VelratoFiscalYearBackupPreparationResult = Nothing
+        Dim backupPreparation As SilaFiscalYearBackupPreparationResult = Nothing
         Try
             ShowWait()
             backupPreparation = Await Task.Run(Function() VelratoFiscalYearClosingService.PrepareBackupData())
@@ -160,7 +160,7 @@ Partial Public Class FrmFiscalYearClosingWizard
             HideWait()
         End Try
         ' ترحيل قاعدة مستقلة يتطلّب نسخة مثبتة (لا ينفّذ أي جزء عملي بلا نجاح/تحقق).
-        If mode = VelratoFiscalYearClosingMode.SeparateDatabase _
+        If mode = SilaFiscalYearClosingMode.SeparateDatabase _
            AndAlso (backupPreparation Is Nothing OrElse Not backupPreparation.AnyVerified) Then
             XtraMessageBox.Show("تعذر إنشاء أي نسخة صالحة لتكوين قاعدة الأرشيف. لم تُمسح قاعدة التشغيل.",
                                 "تعذر الترحيل", MessageBoxButtons.OK, MessageBoxIcon.Hand)
@@ -182,7 +182,7 @@ Partial Public Class FrmFiscalYearClosingWizard
             Next
         End If
         If XtraMessageBox.Show(
-               If(mode = VelratoFiscalYearClosingMode.SeparateDatabase,
+               If(mode = SilaFiscalYearClosingMode.SeparateDatabase,
                   "سيُنشأ أرشيف للسنة حتى " & _analysis.PeriodToDate.ToString("yyyy-MM-dd") _
                   & "، وتبدأ السنة الجديدة في " & Convert.ToDateTime(NewPeriodFromDate.EditValue).ToString("yyyy-MM-dd") _
                   & " بأرصدتها ومخزونها.",

@@ -92,7 +92,7 @@ Partial Public Class FrmFiscalYearClosingWizard
     Friend WithEvents BarDockControlLeft As DevExpress.XtraBars.BarDockControl
     Friend WithEvents BarDockControlRight As DevExpress.XtraBars.BarDockControl
 
-    Private _analysis As SilaFiscalYearClosingAnalysisResult
+    Private _analysis As VelratoFiscalYearClosingAnalysisResult
     Private _completedSuccessfully As Boolean
     Private _changingChoice As Boolean
     Private _updating As Boolean

@@ -10,7 +10,7 @@ Partial Class FrmFixedAssetCard
         Me.GridControl1 = New DevExpress.XtraGrid.GridControl()
         Me.GridView1 = New DevExpress.XtraGrid.Views.Grid.GridView()
         Me.SidePanelTop = New DevExpress.XtraEditors.SidePanel()
-        Me.SaveStatus = New VelratoSaveStatusBar()
+        Me.SaveStatus = New SilaSaveStatusBar()
         Me.GroupControl1 = New DevExpress.XtraEditors.GroupControl()
         Me.GroupControl2 = New DevExpress.XtraEditors.GroupControl()
         Me.lblTreeCostID = New DevExpress.XtraEditors.LabelControl()

@@ -45,7 +45,7 @@ Partial Public Class FrmFixedAssetCard
     Friend WithEvents BtnSave As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents UsefulLifeMonths As DevExpress.XtraEditors.SpinEdit
     Friend WithEvents GroupControl2 As DevExpress.XtraEditors.GroupControl
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
 
     Private Const PermissionName As String = "BarFixedAssetCard"
 

@@ -49,7 +49,7 @@ Public Class FrmFixedAssetDisposal
             Exit Sub
         End If
         XtraMessageBox.Show("تم ترحيل البيع بقيد رقم: " & CStr(res.QaidID), "بيع أصل", MessageBoxButtons.OK, MessageBoxIcon.Information)
-        ClassificationEditor.Level = VelratoDocumentClassificationLevel.Normal
+        ClassificationEditor.Level = SilaDocumentClassificationLevel.Normal
         ' The grid is reloaded so it shows the asset's state after posting. The input fields keep
         ' their values.
         LoadAssets()

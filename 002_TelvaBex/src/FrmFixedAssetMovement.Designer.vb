@@ -62,7 +62,7 @@ Partial Class FrmFixedAssetMovement
         Me.lblTreeCostID = New DevExpress.XtraEditors.LabelControl()
         Me.TreeCostID = New DevExpress.XtraEditors.TextEdit()
         Me.TreeCostName = New DevExpress.XtraEditors.ComboBoxEdit()
-        Me.SaveStatus = New VelratoSaveStatusBar()
+        Me.SaveStatus = New SilaSaveStatusBar()
         Me.lblMovementNote = New DevExpress.XtraEditors.LabelControl()
         Me.MovementNote = New DevExpress.XtraEditors.MemoEdit()
         Me.PanelControl1 = New DevExpress.XtraEditors.PanelControl()
@@ -976,6 +976,6 @@ Partial Class FrmFixedAssetMovement
     Friend WithEvents BtnRefresh As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents BtnCalcBook As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents BtnSave As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
     Friend WithEvents ClassificationWatch As DevExpress.XtraEditors.LabelControl
 End Class

@@ -52,7 +52,7 @@ Public Class FrmFixedAssetMovement
                                                  ClassificationEditor,
                                                  Function() New VelratoDocumentClassificationIdentity("assetmovement", _loadedMovementId, 0),
                                                  Function() "",
-                                                 Sub(stored As VelratoDocumentClassificationLevel) ShowClassification(_loadedMovementId),
+                                                 Sub(stored As SilaDocumentClassificationLevel) ShowClassification(_loadedMovementId),
                                                  New Control() {ClassificationWatch, MovementNote, QaidID, FatoraID, DocumentType, ClassificationEditor.DocumentClassification})
     End Sub
 
@@ -63,7 +63,7 @@ Public Class FrmFixedAssetMovement
     Private Sub ShowClassification(movementId As Long)
         _loadedMovementId = movementId
         ClassificationWatch.Text = "movement:" & movementId.ToString(Globalization.CultureInfo.InvariantCulture)
-        ClassificationEditor.Level = If(movementId > 0, VelratoDocumentClassificationFamilies.ReadLevel("TblFixedAssetMovement", "MovementID", movementId), VelratoDocumentClassificationLevel.Normal)
+        ClassificationEditor.Level = If(movementId > 0, VelratoDocumentClassificationFamilies.ReadLevel("TblFixedAssetMovement", "MovementID", movementId), SilaDocumentClassificationLevel.Normal)
     End Sub
 
     ''' <summary>

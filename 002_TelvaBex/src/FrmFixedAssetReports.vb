@@ -5,7 +5,7 @@ Public Class FrmFixedAssetReports
     Private Const ReportStored As String = "أصول بالمخزن"
     Private Const ReportDisposal As String = "بيع واستبعاد"
     Private Const ReportReconciliation As String = "مطابقة القيود"
-    Private _shell As VelratoReportShellBinder
+    Private _shell As SilaReportShellBinder
 
     Private Sub FrmFixedAssetReports_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' When the access check fails, nothing else on the form is loaded.
@@ -36,7 +36,7 @@ Public Class FrmFixedAssetReports
     ''' </summary>
     Private Sub EnsureReportShell()
         If _shell Is Nothing Then
-            _shell = New VelratoReportShellBinder(
+            _shell = New SilaReportShellBinder(
                 Me, ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary,
                 ReportFilterDrawer, BtnReportFilters, BtnPinReportFilters,
                 ReportDrawerLayout, ReportFilterLayout, BtnShow, PanelControl1,

@@ -52,7 +52,7 @@ Partial Class FrmFixedAssetType
         TypeNote = New DevExpress.XtraEditors.MemoEdit()
         DefaultUsefulLifeMonths = New DevExpress.XtraEditors.SpinEdit()
         PanelControl1 = New DevExpress.XtraEditors.PanelControl()
-        SaveStatus = New VelratoSaveStatusBar()
+        SaveStatus = New SilaSaveStatusBar()
         BtnPrint = New DevExpress.XtraEditors.SimpleButton()
         BtnRefresh = New DevExpress.XtraEditors.SimpleButton()
         BtnNew = New DevExpress.XtraEditors.SimpleButton()
@@ -685,7 +685,7 @@ Partial Class FrmFixedAssetType
     Friend WithEvents SidePanelTop As DevExpress.XtraEditors.SidePanel
     Friend WithEvents GroupControl1 As DevExpress.XtraEditors.GroupControl
     Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
     Friend WithEvents FixedAssetTypeID As DevExpress.XtraEditors.TextEdit
     Friend WithEvents lblTypeName As DevExpress.XtraEditors.LabelControl
     Friend WithEvents TypeName As DevExpress.XtraEditors.TextEdit

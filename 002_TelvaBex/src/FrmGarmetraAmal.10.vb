@@ -305,7 +305,7 @@ Partial Public Class FrmGarmetraAmal
         TreeMelsavel.Text = ""
         If BranchTreeID <= 0 Then Return
 
-        Dim Balance As VelratoScopedAccountBalanceResult = Await VelratoScopedAccountBalance.ReadCurrentAsync(OBJ.SQLconn.ConnectionString, BranchTreeID, CurrID, CurrID)
+        Dim Balance As SilaScopedAccountBalanceResult = Await VelratoScopedAccountBalance.ReadCurrentAsync(OBJ.SQLconn.ConnectionString, BranchTreeID, CurrID, CurrID)
         ' Only the request that is still the latest may write the result. The form must not be
         ' closing, and the order and branch must be the same ones read before the await. An older
         ' read that finishes late is dropped, so it cannot overwrite a newer balance.

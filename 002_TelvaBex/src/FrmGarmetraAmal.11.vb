@@ -54,7 +54,7 @@ Partial Public Class FrmGarmetraAmal
             Dim connString As String = OBJ.SQLconn.ConnectionString
             ' The number format settings are captured once, up front. All amounts and words on
             ' this print then share one format even if the settings change meanwhile.
-            Dim printNumberSnapshot = SilaNumberFormat.Capture(connString)
+            Dim printNumberSnapshot = VelratoNumberFormat.Capture(connString)
 
             ' CREATE TABLE REPORT
             Dim ds As New System.Data.DataSet

@@ -101,7 +101,7 @@ Partial Public Class FrmGarmetraAmal
         End Using
     End Function
 
-    Private Sub ApplyWorkOrderBranchBalanceOutput(ByVal report As DevExpress.XtraReports.UI.XtraReport, ByVal balance As VelratoScopedAccountBalanceResult, ByVal currencyName As String, ByVal mobileText As String)
+    Private Sub ApplyWorkOrderBranchBalanceOutput(ByVal report As DevExpress.XtraReports.UI.XtraReport, ByVal balance As SilaScopedAccountBalanceResult, ByVal currencyName As String, ByVal mobileText As String)
         ' A missing, incomplete or no-longer-current balance hides the balance field instead of
         ' printing a figure.
         If balance Is Nothing OrElse Not balance.IsComplete OrElse Not VelratoScopedAccountBalance.IsCurrent(balance) Then

@@ -30,7 +30,7 @@ Partial Public Class FrmGarmetraAmal
             Function()
                 ' 7777 is the work-order document type; the same value filters every UPDATE in
                 ' BtnSave_Click and is passed to the quick actions.
-                Return New SilaDocumentClassificationIdentity("workorder", CLng(OBJ.ToDec(GarmetraAmalID.Text)), CLng(7777))
+                Return New VelratoDocumentClassificationIdentity("workorder", CLng(OBJ.ToDec(GarmetraAmalID.Text)), CLng(7777))
             End Function,
             Function()
                 Return If(DeletedDocumentLable.Visible, "المستند محذوف.", "")
@@ -166,7 +166,7 @@ Partial Public Class FrmGarmetraAmal
             ' Zero rows or more than one both reject, and the frame is checked again after the
             ' read.
             If Not IsWorkOrderEditFrameCurrent(orderID, source, actor, scopeIdentity) OrElse records.Rows.Count <> 1 Then Return False
-            Dim recordContext As SilaPermissionContext = Nothing
+            Dim recordContext As VelratoPermissionContext = Nothing
             ' The permission action comes from the state stored in the database, not from the
             ' state combo on screen.
             If Not SilaWorkOrderEditRecordContext.TryCreate(records.Rows(0), orderID, recordContext) OrElse
@@ -247,7 +247,7 @@ Partial Public Class FrmGarmetraAmal
         If OBJ.ToDec(GarmetraAmalID.Text) = 0 Then
             Del.Text = 0
             Dim saveOperation = SaveStatus.BeginOperation()
-            Dim result As SilaIdentityInsertResult
+            Dim result As VelratoIdentityInsertResult
             Try
                 result = OBJ.SaveNewWorkOrderAtomic(Me, CLng(OBJ.ToDec(User)), cond,
                     ItemName.Text.Trim(), UnitName.Text.Trim(), CDec(OBJ.ToDec(FatoraKmia.Text)), Nothing)

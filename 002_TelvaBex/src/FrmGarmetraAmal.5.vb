@@ -92,8 +92,8 @@ Partial Public Class FrmGarmetraAmal
         SaveStatus.ReportNew()
     End Sub
 
-    Private Function BuildPrintFrame() As SilaReportFrameInfo
-        Dim frame As New SilaReportFrameInfo With {
+    Private Function BuildPrintFrame() As VelratoReportFrameInfo
+        Dim frame As New VelratoReportFrameInfo With {
             .Title = "أوامر العمل",
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

@@ -6,7 +6,7 @@ Partial Class FrmGarmetraAmal
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.ClassificationEditor = New TelvaBex.SilaDocumentClassificationEditor()
+        Me.ClassificationEditor = New TelvaBex.VelratoDocumentClassificationEditor()
         Me.ClassificationHeader = New System.Windows.Forms.Panel()
         Me.DeletedDocumentLable = New DevExpress.XtraEditors.SimpleButton()
         Me.components = New System.ComponentModel.Container()

@@ -103,7 +103,7 @@ Partial Public Class FrmGarmetraAmal
     ''' than DevExpress. The designer can only load them while that reference is present.
     ''' </summary>
     Friend WithEvents SaveStatus As SilaSaveStatusBar
-    Friend WithEvents ClassificationEditor As SilaDocumentClassificationEditor
+    Friend WithEvents ClassificationEditor As VelratoDocumentClassificationEditor
     Friend WithEvents ClassificationHeader As System.Windows.Forms.Panel
 
 #Region "Global"

@@ -152,9 +152,9 @@ Partial Public Class FrmGarmetraAmalHaraka
     ''' <summary>
     ''' The plan is attached once per form and reused by Load.
     ''' </summary>
-    Private Function ColumnPlan() As SilaReportColumnPlan
+    Private Function ColumnPlan() As VelratoReportColumnPlan
         If _columnPlan Is Nothing Then
-            _columnPlan = SilaReportColumnPlan.Attach(Me, GridView1, ColumnLayoutVersion, AddressOf GarmetraAmalColumnOrder, AddressOf GarmetraAmalDefaultsForOldLayout, AddressOf EnforceGarmetraAmalColumnRules, AddressOf GarmetraAmalPrintWeight)
+            _columnPlan = VelratoReportColumnPlan.Attach(Me, GridView1, ColumnLayoutVersion, AddressOf GarmetraAmalColumnOrder, AddressOf GarmetraAmalDefaultsForOldLayout, AddressOf EnforceGarmetraAmalColumnRules, AddressOf GarmetraAmalPrintWeight)
         End If
         Return _columnPlan
     End Function
@@ -239,9 +239,9 @@ Partial Public Class FrmGarmetraAmalHaraka
 #End Region
 
 #Region "Print"
-    Private Function BuildPrintFrame(ByVal company As SilaReportFrameCompany) As SilaReportFrameInfo
+    Private Function BuildPrintFrame(ByVal company As VelratoReportFrameCompany) As VelratoReportFrameInfo
         EnsureReportShell()
-        Dim frame As New SilaReportFrameInfo With {.Title = "أوامر العمل", .BranchId = BranchID.Text, .PrintedBy = Convert.ToString(UserCaption), .PrintedAt = Now, .Company = company}
+        Dim frame As New VelratoReportFrameInfo With {.Title = "أوامر العمل", .BranchId = BranchID.Text, .PrintedBy = Convert.ToString(UserCaption), .PrintedAt = Now, .Company = company}
         ' The title of the applied filter is preferred. When there is none, the current filter
         ' editors are captured as they stand.
         frame.AddFilters(If(_shell.AppliedFilterTitle, _shell.CaptureFilters()))

@@ -10,7 +10,7 @@ Imports Newtonsoft.Json.Linq
 Partial Public Class FrmGarmetraAmalHaraka
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Friend Function BuildPrintLink(Optional company As SilaReportFrameCompany = Nothing) As PrintableComponentLink
+    Friend Function BuildPrintLink(Optional company As VelratoReportFrameCompany = Nothing) As PrintableComponentLink
         Dim printingSystem As New PrintingSystem
         Dim link As New PrintableComponentLink(printingSystem)
         printingSystem.Links.Add(link)

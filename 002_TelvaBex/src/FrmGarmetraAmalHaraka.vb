@@ -73,7 +73,7 @@ Partial Public Class FrmGarmetraAmalHaraka
     ''' it is Object holding a boxed True. Any test against it is late-bound.
     ''' </summary>
     Dim SkipEvent = True
-    Private _shell As VelratoReportShellBinder
+    Private _shell As SilaReportShellBinder
     ''' <summary>
     ''' Being Const, this string is fixed at compile time and copied into every place in this class
     ''' that reads it.

@@ -97,7 +97,7 @@ Partial Public Class FrmHarakatAmalyat
     ''' </summary>
     Private Sub EnsureReportShell()
         If _shell Is Nothing Then
-            _shell = New VelratoReportShellBinder(
+            _shell = New SilaReportShellBinder(
                 Me, ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary,
                 ReportFilterDrawer, BtnReportFilters, BtnPinReportFilters,
                 ReportDrawerLayout, ReportFilterLayout,

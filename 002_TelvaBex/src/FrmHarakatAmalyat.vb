@@ -25,7 +25,7 @@ Partial Public Class FrmHarakatAmalyat
     ''' Both stay Nothing until assigned. Any member access on them before that raises a
     ''' NullReferenceException.
     ''' </summary>
-    Private _columnPlan As SilaReportColumnPlan
+    Private _columnPlan As VelratoReportColumnPlan
     Private _shell As SilaReportShellBinder
 
     ''' <summary>

@@ -105,10 +105,10 @@ Partial Public Class FrmHarakatEsteqbal
         End If
     End Sub
 
-    Private Function ColumnPlan() As SilaReportColumnPlan
+    Private Function ColumnPlan() As VelratoReportColumnPlan
         If _columnPlan Is Nothing Then
             ' The plan is attached once and cached, so later calls reuse the same instance.
-            _columnPlan = SilaReportColumnPlan.Attach(Me, GridView1, ColumnLayoutVersion, AddressOf HospitalColumnOrder, AddressOf HospitalDefaultsForOldLayout, Nothing, AddressOf HospitalPrintWeight)
+            _columnPlan = VelratoReportColumnPlan.Attach(Me, GridView1, ColumnLayoutVersion, AddressOf HospitalColumnOrder, AddressOf HospitalDefaultsForOldLayout, Nothing, AddressOf HospitalPrintWeight)
         End If
         Return _columnPlan
     End Function

@@ -50,7 +50,7 @@ Partial Public Class FrmHarakatEsteqbal
             Dim SplitCols As String = ""
             ' The split amount columns are selected only when they exist. The trailing comma joins
             ' them to the subquery that follows.
-            If SilaHospitalSettlement.SplitColumnsExist(OBJ.SQLconn) Then
+            If VelratoHospitalSettlement.SplitColumnsExist(OBJ.SQLconn) Then
                 SplitCols = " a.HospitalCashAmount, a.HospitalCardAmount,"
             End If
 
@@ -83,7 +83,7 @@ Partial Public Class FrmHarakatEsteqbal
                 ' Missing doctor or company names show as "-" in the grid and the report.
                 If IsDBNull(MyDt.Rows(r).Item("DocName")) Then MyDt.Rows(r).Item("DocName") = "-"
                 If IsDBNull(MyDt.Rows(r).Item("ComName")) Then MyDt.Rows(r).Item("ComName") = "-"
-                MyDt.Rows(r).Item("PayChannelName") = SilaHospitalSettlement.ChannelNameFromRow(
+                MyDt.Rows(r).Item("PayChannelName") = VelratoHospitalSettlement.ChannelNameFromRow(
                     MyDt.Rows(r).Item("PayMethod"),
                     If(HasSplit, MyDt.Rows(r).Item("HospitalCashAmount"), Nothing),
                     If(HasSplit, MyDt.Rows(r).Item("HospitalCardAmount"), Nothing))
@@ -147,9 +147,9 @@ Partial Public Class FrmHarakatEsteqbal
 
         SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Me.Text & " ]  عند الساعة: " & Now & " ")
     End Sub
-    Private Function BuildGridPrintFrame() As SilaReportFrameInfo
+    Private Function BuildGridPrintFrame() As VelratoReportFrameInfo
         EnsureReportShell()
-        Dim frame As New SilaReportFrameInfo With {
+        Dim frame As New VelratoReportFrameInfo With {
             .Title = Me.Text.Trim(),
             .PrintedBy = Convert.ToString(TelvaBexModule.UserCaption),
             .PrintedAt = Now

@@ -86,7 +86,7 @@ Partial Public Class FrmHarakatEsteqbal
     ''' <summary>
     ''' Nothing until assigned, like _shell.
     ''' </summary>
-    Private _columnPlan As SilaReportColumnPlan
+    Private _columnPlan As VelratoReportColumnPlan
 
     ''' <summary>
     ''' Field initializers such as MyDt run before this body, so the table already exists when

@@ -73,7 +73,7 @@ Partial Public Class FrmHarakatKhedma
     ''' </summary>
     Private Sub EnsureReportShell()
         If _shell Is Nothing Then
-            _shell = New VelratoReportShellBinder(Me, ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary, ReportFilterDrawer, BtnReportFilters, BtnPinReportFilters, ReportDrawerLayout, ReportFilterLayout,
+            _shell = New SilaReportShellBinder(Me, ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary, ReportFilterDrawer, BtnReportFilters, BtnPinReportFilters, ReportDrawerLayout, ReportFilterLayout,
                                                btn_Search, PanelControl1, BtnReportMore, ReportCommandsMenu, AddressOf SyncReportCommands, TransactionDescriptions())
             _shell.CommitOnBind(GridControl1)
         End If

@@ -33,7 +33,7 @@ Partial Public Class FrmHarakatKhedma
     ''' Both fields stay Nothing until assigned; the constructor here does not set them, so any
     ''' member access on them before assignment throws a NullReferenceException.
     ''' </summary>
-    Private _columnPlan As SilaReportColumnPlan
+    Private _columnPlan As VelratoReportColumnPlan
     Private _shell As SilaReportShellBinder
 
     ''' <summary>

@@ -486,7 +486,7 @@ Public Class FrmHospitalRoom
 
         If OBJ.ToDec(ItemID.Text, Nothing) = 0 Then
 
-            Dim Request As New SilaItemCreationRequest With {
+            Dim Request As New VelratoItemCreationRequest With {
                 .ItemName = ItemName.Text,
                 .IsApprovedSystemGenerated = True,
                 .SaveUser = User,
@@ -632,9 +632,9 @@ Public Class FrmHospitalRoom
 
 #Region "Print"
 
-    Private Function BuildPrintFrame() As SilaReportFrameInfo
+    Private Function BuildPrintFrame() As VelratoReportFrameInfo
 
-        Dim PeriodInfo As New SilaReportFrameInfo With {
+        Dim PeriodInfo As New VelratoReportFrameInfo With {
             .Title = "تقرير الغرف",
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

@@ -6,7 +6,7 @@ Public Class FrmInvoiceExpenseEditor
     Private ReadOnly _entry As SilaInvoiceExpenseGridUi
 
     ''' <summary>بنود بعد الاعتماد من واجهة الشبكة.</summary>
-    Public ReadOnly Property ExpenseLines As List(Of SilaInvoiceExpenseLine)
+    Public ReadOnly Property ExpenseLines As List(Of VelratoInvoiceExpenseLine)
         Get
             ' Each read calls CommitLines again instead of returning a stored list.
             Return _entry.CommitLines()
@@ -16,7 +16,7 @@ Public Class FrmInvoiceExpenseEditor
     ''' <summary>
     ''' ينشئ نافذة مع جدول البنود وأزرار الحفظ والإلغاء.
     ''' </summary>
-    Public Sub New(connectionString As String, lines As IEnumerable(Of SilaInvoiceExpenseLine),
+    Public Sub New(connectionString As String, lines As IEnumerable(Of VelratoInvoiceExpenseLine),
         Optional template As Boolean = True)
         ' The default template value of True gives the manufacturing title. The same flag is
         ' passed to the grid.

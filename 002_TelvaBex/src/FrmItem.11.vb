@@ -281,7 +281,7 @@ Partial Public Class FrmItem
 
         ' The old ID is read before it is overwritten, so a real group change can be detected.
         Dim PreviousGroupID As Long? = NullableMasterID(ItemFilterGroupID)
-        Dim SelectedGroup As SilaItemFilterGroupLookup = FindFilterGroupByName(ItemFilterGroupName.Text)
+        Dim SelectedGroup As VelratoItemFilterGroupLookup = FindFilterGroupByName(ItemFilterGroupName.Text)
         Dim CurrentGroupID As Long? = Nothing
         If SelectedGroup IsNot Nothing Then CurrentGroupID = SelectedGroup.FilterGroupID
         ItemFilterGroupID.Text = If(CurrentGroupID.HasValue, CurrentGroupID.Value.ToString, "")
@@ -305,7 +305,7 @@ Partial Public Class FrmItem
     Private Sub ItemFilterClassificationName_EditValueChanged(sender As Object, e As EventArgs) Handles ItemFilterClassificationName.EditValueChanged
         If _refreshingItemFilterEditors Then Return
 
-        Dim SelectedClassification As SilaItemFilterClassificationLookup = FindFilterClassificationByName(ItemFilterClassificationName.Text)
+        Dim SelectedClassification As VelratoItemFilterClassificationLookup = FindFilterClassificationByName(ItemFilterClassificationName.Text)
         Dim SelectedGroupID As Long? = NullableMasterID(ItemFilterGroupID)
         ' An ID is stored only when the classification belongs to the current group. A typed or
         ' stale name leaves the ID empty.

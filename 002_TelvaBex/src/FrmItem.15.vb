@@ -254,8 +254,8 @@ Partial Public Class FrmItem
     ''' The header carries the item ID and name plus the serial grid's active filter, so the
     ''' printout states which rows it covers.
     ''' </summary>
-    Private Function BuildSerialPrintFrame() As SilaReportFrameInfo
-        Dim Frame As New SilaReportFrameInfo With {
+    Private Function BuildSerialPrintFrame() As VelratoReportFrameInfo
+        Dim Frame As New VelratoReportFrameInfo With {
             .Title = "تقرير بالأرقام التسلسلية للصنف",
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

@@ -143,7 +143,7 @@ Partial Public Class FrmItem
         End If
     End Sub
     Private Sub BtnExcel_Click(sender As Object, e As EventArgs) Handles BtnExcel.Click
-        Using frm As New FrmSmartImport(New SilaItemImportProfile, New SilaImportHostContext())
+        Using frm As New FrmSmartImport(New SilaItemImportProfile, New VelratoImportHostContext())
             frm.ShowDialog(Me)
         End Using
         ' The form is reset after the import dialog closes, whatever the import result was.

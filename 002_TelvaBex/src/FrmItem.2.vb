@@ -24,10 +24,10 @@ Partial Public Class FrmItem
     Private is_Dirty As Boolean = False
     Dim TempFrmSearchItem As New FrmSearchItem
     Private TempFrmSearchTreeItemNisba As New FrmSearchTree
-    Private _itemMasterCategories As New List(Of SilaItemCategoryLookup)
-    Private _itemMasterSeries As New List(Of SilaItemCodeSeriesLookup)
-    Private _itemFilterGroups As New List(Of SilaItemFilterGroupLookup)
-    Private _itemFilterClassifications As New List(Of SilaItemFilterClassificationLookup)
+    Private _itemMasterCategories As New List(Of VelratoItemCategoryLookup)
+    Private _itemMasterSeries As New List(Of VelratoItemCodeSeriesLookup)
+    Private _itemFilterGroups As New List(Of VelratoItemFilterGroupLookup)
+    Private _itemFilterClassifications As New List(Of VelratoItemFilterClassificationLookup)
     Private ReadOnly _itemMasterPlusGesture As New FrmItemMasterEmbeddedButtonGesture
     ' ----------------------------- SMART TOUCH HOUSE CONNECTING SYSTEM -----------------------------------------------
     Dim HA_URL = ProgDr("HomeAssistantURL")

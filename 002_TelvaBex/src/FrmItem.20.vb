@@ -76,7 +76,7 @@ Partial Public Class FrmItem
 
             ' The history entry is captured before applying. Its description is filled in and
             ' published only after a nonzero update count is known.
-            Dim historyEntry As SilaUserHistoryBatchEntry = TelvaBexModule.CaptureUserHistoryEntry(0L, 0L, "تصحيح تكلفة الأصناف", "تصحيح تكلفة الأصناف بعد المعاينة")
+            Dim historyEntry As VelratoUserHistoryBatchEntry = TelvaBexModule.CaptureUserHistoryEntry(0L, 0L, "تصحيح تكلفة الأصناف", "تصحيح تكلفة الأصناف بعد المعاينة")
             Dim result As SilaItemCostRepairResult = Await Task.Run(Function() ApplyItemCostRepair(connectionString, costAsSarShra, previewData))
 
             Try

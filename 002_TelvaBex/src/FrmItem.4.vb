@@ -204,7 +204,7 @@ Partial Public Class FrmItem
     Private Sub RefreshFilterGroupItems()
         Dim selectedName As String = ItemFilterGroupName.Text
         ItemFilterGroupName.Properties.Items.Clear()
-        For Each itemGroup As SilaItemFilterGroupLookup In _itemFilterGroups
+        For Each itemGroup As VelratoItemFilterGroupLookup In _itemFilterGroups
             ' An inactive group stays listed when it is the item's original group, so an existing
             ' item can still show its saved value.
             If itemGroup.IsActive OrElse
@@ -224,14 +224,14 @@ Partial Public Class FrmItem
         If _itemFilterClassificationsSkipArmed AndAlso NullableIDsEqual(_itemFilterClassificationsLastGroupID, filterGroupID) Then
             _itemFilterClassificationsSkipArmed = False
         Else
-            _itemFilterClassifications = New List(Of SilaItemFilterClassificationLookup)()
+            _itemFilterClassifications = New List(Of VelratoItemFilterClassificationLookup)()
             _itemFilterClassifications = SilaItemFilterDimensionService.LoadClassifications(
                 ItemMasterConnectionString, filterGroupID, True)
             _itemFilterClassificationsLastGroupID = filterGroupID
             _itemFilterClassificationsSkipArmed = True
         End If
         ItemFilterClassificationName.Properties.Items.Clear()
-        For Each classification As SilaItemFilterClassificationLookup In _itemFilterClassifications
+        For Each classification As VelratoItemFilterClassificationLookup In _itemFilterClassifications
             If classification.IsActive OrElse
                (_originalItemFilterClassificationID.HasValue AndAlso
                 classification.FilterClassificationID = _originalItemFilterClassificationID.Value) Then
@@ -244,7 +244,7 @@ Partial Public Class FrmItem
     Private Sub ApplyNewItemMasterDefaults()
         RefreshItemMasterLookups()
         Dim defaultSeriesID As Long = 0
-        For Each series As SilaItemCodeSeriesLookup In _itemMasterSeries
+        For Each series As VelratoItemCodeSeriesLookup In _itemMasterSeries
             ' Among active defaults the lowest ID wins, so defaults 7 and 3 give 3. Inactive
             ' defaults are ignored.
             If series.IsDefault AndAlso series.IsActive AndAlso
@@ -269,7 +269,7 @@ Partial Public Class FrmItem
 
     Private Sub RefreshCurrentItemMasterNames()
         ItemCategoryName.Text = ""
-        For Each category As SilaItemCategoryLookup In _itemMasterCategories
+        For Each category As VelratoItemCategoryLookup In _itemMasterCategories
             If category.CategoryID = CLng(OBJ.ToDec(ItemCategoryID.Text, Nothing)) Then
                 ItemCategoryName.Text = FrmItemMasterUiLogic.DisplayLookupName(category.DisplayPath, category.IsActive)
                 Exit For
@@ -281,7 +281,7 @@ Partial Public Class FrmItem
             _refreshingItemFilterEditors = True
             Dim groupID As Long? = NullableMasterID(ItemFilterGroupID)
             ItemFilterGroupName.Text = ""
-            For Each filterGroup As SilaItemFilterGroupLookup In _itemFilterGroups
+            For Each filterGroup As VelratoItemFilterGroupLookup In _itemFilterGroups
                 If groupID.HasValue AndAlso filterGroup.FilterGroupID = groupID.Value Then
                     ItemFilterGroupName.Text = filterGroup.GroupName
                     Exit For
@@ -290,7 +290,7 @@ Partial Public Class FrmItem
             RefreshFilterClassificationItems(groupID)
             Dim classificationID As Long? = NullableMasterID(ItemFilterClassificationID)
             ItemFilterClassificationName.Text = ""
-            For Each classification As SilaItemFilterClassificationLookup In _itemFilterClassifications
+            For Each classification As VelratoItemFilterClassificationLookup In _itemFilterClassifications
                 If classificationID.HasValue AndAlso classification.FilterClassificationID = classificationID.Value Then
                     ItemFilterClassificationName.Text = classification.ClassificationName
                     ' Exit Sub still runs the Finally block, so the flag is reset on this path
@@ -317,7 +317,7 @@ Partial Public Class FrmItem
     End Function
 
     Private Sub RefreshEffectiveCodeSeries()
-        Dim series As SilaItemCodeSeriesLookup =
+        Dim series As VelratoItemCodeSeriesLookup =
             FrmItemMasterUiLogic.ResolveEffectiveSeries(_itemMasterCategories, _itemMasterSeries,
                                                        NullableMasterID(ItemCategoryID))
         ItemCodeSeriesID.Text = If(series Is Nothing, "", series.SeriesID.ToString())
@@ -333,9 +333,9 @@ Partial Public Class FrmItem
         RefreshEffectiveCodeSeries()
     End Sub
 
-    Private Function FindSelectedSeries() As SilaItemCodeSeriesLookup
+    Private Function FindSelectedSeries() As VelratoItemCodeSeriesLookup
         Dim selectedSeriesID As Long = CLng(OBJ.ToDec(ItemCodeSeriesID.Text, Nothing))
-        For Each series As SilaItemCodeSeriesLookup In _itemMasterSeries
+        For Each series As VelratoItemCodeSeriesLookup In _itemMasterSeries
             If series.SeriesID = selectedSeriesID Then Return series
         Next
         Return Nothing
@@ -349,13 +349,13 @@ Partial Public Class FrmItem
         table.Columns.Add("Col5", GetType(String))
         Select Case kind
             Case "Category"
-                For Each category As SilaItemCategoryLookup In _itemMasterCategories
+                For Each category As VelratoItemCategoryLookup In _itemMasterCategories
                     ' The search lists only active entries, even when the item still points at an
                     ' inactive one.
                     If category.IsActive Then table.Rows.Add(0, category.CategoryID, category.DisplayPath, category.CategoryCode)
                 Next
             Case "Series"
-                For Each series As SilaItemCodeSeriesLookup In _itemMasterSeries
+                For Each series As VelratoItemCodeSeriesLookup In _itemMasterSeries
                     If series.IsActive Then table.Rows.Add(0, series.SeriesID, series.SeriesName, series.SeriesCode)
                 Next
         End Select
@@ -439,7 +439,7 @@ Partial Public Class FrmItem
         _originalItemFilterClassificationID = NullableMasterID(ItemFilterClassificationID)
     End Sub
 
-    Private Function FindFilterGroupByName(name As String) As SilaItemFilterGroupLookup
+    Private Function FindFilterGroupByName(name As String) As VelratoItemFilterGroupLookup
         For Each filterGroup In _itemFilterGroups
             ' Both sides are trimmed and compared ignoring case in the current culture; a Nothing
             ' name matches only a blank group name, and the first match wins.

@@ -28,7 +28,7 @@ Partial Public Class FrmItem
             If Not isNewItem AndAlso Not AllowItemChildMutation(False) Then Exit Sub
 
             Dim selectedCategoryID As Long? = NullableMasterID(ItemCategoryID)
-            Dim selectedSeries As SilaItemCodeSeriesLookup
+            Dim selectedSeries As VelratoItemCodeSeriesLookup
             Dim codeSaveDecision As FrmItemCodeSaveDecision
             Try
                 ' Only existing rows are checked here; a new item cannot yet be a non-standard

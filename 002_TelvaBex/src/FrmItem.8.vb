@@ -198,8 +198,8 @@ Partial Public Class FrmItem
 
     End Sub
 
-    Private Function BuildPrintFrame() As SilaReportFrameInfo
-        Dim frame As New SilaReportFrameInfo With {
+    Private Function BuildPrintFrame() As VelratoReportFrameInfo
+        Dim frame As New VelratoReportFrameInfo With {
             .Title = "الأصناف",
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

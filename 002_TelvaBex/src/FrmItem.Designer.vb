@@ -13,7 +13,7 @@ Partial Class FrmItem
     Friend WithEvents colItemCode As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents colItemCategory As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents colItemName As DevExpress.XtraGrid.Columns.GridColumn
-    Friend WithEvents RecordStatus As Global.TelvaBex.VelratoSaveStatusBar
+    Friend WithEvents RecordStatus As Global.TelvaBex.SilaSaveStatusBar
     Friend WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
     Friend WithEvents GroupInVisibleField As DevExpress.XtraEditors.GroupControl
     Friend WithEvents Del As DevExpress.XtraEditors.LabelControl

@@ -123,7 +123,7 @@ Partial Public Class FrmItem
     ''' cannot be changed while the program runs.
     ''' </summary>
     Private Const LargeItemGridRowAutoHeightLimit As Integer = 200
-    Private _itemImageViewLoader As SilaItemImageViewLoader
+    Private _itemImageViewLoader As VelratoItemImageViewLoader
     Private _itemImageRepository As DevExpress.XtraEditors.Repository.RepositoryItemImageEdit
     Private _itemImageAdjustQueued As Boolean
     Private _restoringUnitOrder As Boolean

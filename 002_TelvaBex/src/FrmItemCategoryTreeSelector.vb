@@ -12,7 +12,7 @@ Partial Public Class FrmItemCategoryTreeSelector
     Private _includeInactive As Boolean
     Private _isPreparing As Boolean
     Private _lastSearchText As String = ""
-    Private _selectableCategories As New List(Of SilaItemCategoryLookup)()
+    Private _selectableCategories As New List(Of VelratoItemCategoryLookup)()
     Private _freshOpeningPending As Boolean
     Private _selectMultiple As Boolean
     Private _selectedCategoryIds() As Long = Array.Empty(Of Long)()
@@ -167,7 +167,7 @@ Partial Public Class FrmItemCategoryTreeSelector
     ''' </summary>
     Private Function CheckedCategories() As Long()
         Return TreeListCategories.GetAllCheckedNodes().
-            Select(Function(node) TryCast(TreeListCategories.GetDataRecordByNode(node), SilaItemCategoryLookup)).
+            Select(Function(node) TryCast(TreeListCategories.GetDataRecordByNode(node), VelratoItemCategoryLookup)).
             Where(Function(category) SilaItemCategorySelectorLogic.CanSelectCategory(category, False)).
             Select(Function(category) category.CategoryID).
             ToArray()
@@ -210,7 +210,7 @@ Partial Public Class FrmItemCategoryTreeSelector
         End If
 
         Dim focusedNode As TreeListNode = TreeListCategories.FocusedNode
-        Dim parentCategory As SilaItemCategoryLookup = If(focusedNode Is Nothing, Nothing, TryCast(TreeListCategories.GetDataRecordByNode(focusedNode), SilaItemCategoryLookup))
+        Dim parentCategory As VelratoItemCategoryLookup = If(focusedNode Is Nothing, Nothing, TryCast(TreeListCategories.GetDataRecordByNode(focusedNode), VelratoItemCategoryLookup))
         If parentCategory Is Nothing Then
             XtraMessageBox.Show("اختر الفئة الأب من الشجرة أولاً.", "فئة فرعية جديدة", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return
@@ -232,7 +232,7 @@ Partial Public Class FrmItemCategoryTreeSelector
 
         ' The new record goes out with ID 0 and an empty code. The stored ID comes back as
         ' saveResult.EntityID.
-        Dim newCategory As New SilaItemCategoryLookup() With {
+        Dim newCategory As New VelratoItemCategoryLookup() With {
             .CategoryID = 0L,
             .CategoryCode = "",
             .CategoryName = categoryName,
@@ -243,7 +243,7 @@ Partial Public Class FrmItemCategoryTreeSelector
             .BarPrinter = ""
         }
 
-        Dim saveResult As SilaItemMasterSaveResult
+        Dim saveResult As VelratoItemMasterSaveResult
         Try
 
             saveResult = SilaItemMasterDataService.SaveCategory(newCategory, _connectionString, _saveUser)
@@ -270,7 +270,7 @@ Partial Public Class FrmItemCategoryTreeSelector
             Return
         End If
 
-        Dim selectableCategoryToFocus As SilaItemCategoryLookup = Nothing
+        Dim selectableCategoryToFocus As VelratoItemCategoryLookup = Nothing
         Try
 
             ' Guards the reload and the cleared search from the filter handlers, which would
@@ -330,7 +330,7 @@ Partial Public Class FrmItemCategoryTreeSelector
             Return
         End If
 
-        Dim category = TryCast(TreeListCategories.GetDataRecordByNode(node), SilaItemCategoryLookup)
+        Dim category = TryCast(TreeListCategories.GetDataRecordByNode(node), VelratoItemCategoryLookup)
         ' Inactive categories pass only when the dialog was prepared with includeInactive.
         If Not SilaItemCategorySelectorLogic.CanSelectCategory(category, _includeInactive) Then
             Return
@@ -542,7 +542,7 @@ Partial Public Class FrmItemCategoryTreeSelector
         End If
 
         Dim node As TreeListNode = TreeListCategories.FocusedNode
-        Dim category = If(node Is Nothing, Nothing, TryCast(TreeListCategories.GetDataRecordByNode(node), SilaItemCategoryLookup))
+        Dim category = If(node Is Nothing, Nothing, TryCast(TreeListCategories.GetDataRecordByNode(node), VelratoItemCategoryLookup))
         BtnSelect.Enabled = SilaItemCategorySelectorLogic.CanSelectCategory(category, _includeInactive)
         ' Adding a subcategory needs an active focused category, the same rule AddSubCategory
         ' enforces.
@@ -563,7 +563,7 @@ Partial Public Class FrmItemCategoryTreeSelector
         }
 
         Dim focusedNode As TreeListNode = TreeListCategories.FocusedNode
-        Dim focusedCategory = If(focusedNode Is Nothing, Nothing, TryCast(TreeListCategories.GetDataRecordByNode(focusedNode), SilaItemCategoryLookup))
+        Dim focusedCategory = If(focusedNode Is Nothing, Nothing, TryCast(TreeListCategories.GetDataRecordByNode(focusedNode), VelratoItemCategoryLookup))
         If focusedCategory IsNot Nothing Then
             state.FocusedCategoryID = focusedCategory.CategoryID
         End If
@@ -571,14 +571,14 @@ Partial Public Class FrmItemCategoryTreeSelector
         ' The top row is stored by category ID rather than by index, so restoring it does not
         ' depend on the tree's row positions.
         Dim topNode As TreeListNode = TreeListCategories.GetNodeByVisibleIndex(TreeListCategories.TopVisibleNodeIndex)
-        Dim topCategory = If(topNode Is Nothing, Nothing, TryCast(TreeListCategories.GetDataRecordByNode(topNode), SilaItemCategoryLookup))
+        Dim topCategory = If(topNode Is Nothing, Nothing, TryCast(TreeListCategories.GetDataRecordByNode(topNode), VelratoItemCategoryLookup))
         If topCategory IsNot Nothing Then
             state.TopVisibleCategoryID = topCategory.CategoryID
         End If
 
         For Each node As TreeListNode In TreeListCategories.GetNodeList()
             If node.Expanded Then
-                Dim category = TryCast(TreeListCategories.GetDataRecordByNode(node), SilaItemCategoryLookup)
+                Dim category = TryCast(TreeListCategories.GetDataRecordByNode(node), VelratoItemCategoryLookup)
                 If category IsNot Nothing Then
                     state.ExpandedCategoryIDs.Add(category.CategoryID)
                 End If

@@ -43,7 +43,7 @@ Partial Class FrmItemCodeSeriesCard
         Me.LblSeriesPreview = New DevExpress.XtraEditors.LabelControl()
         Me.TxtSeriesID = New DevExpress.XtraEditors.TextEdit()
         Me.PanelCommands = New DevExpress.XtraEditors.PanelControl()
-        Me.SaveStatus = New TelvaBex.VelratoSaveStatusBar()
+        Me.SaveStatus = New TelvaBex.SilaSaveStatusBar()
         Me.LblHint = New DevExpress.XtraEditors.LabelControl()
         Me.BtnSave = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnNew = New DevExpress.XtraEditors.SimpleButton()
@@ -400,5 +400,5 @@ Partial Class FrmItemCodeSeriesCard
     Friend WithEvents LblHint As LabelControl
     Friend WithEvents BtnSave As SimpleButton
     Friend WithEvents BtnNew As SimpleButton
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
 End Class

@@ -21,7 +21,7 @@ Partial Public Class FrmItemHaraka
         End If
 
         If _reportFilterPresentation Is Nothing Then
-            _reportFilterPresentation = New VelratoReportFilterPresentation(ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary, ReportFilterDrawer, BtnReportFilters, BtnPinReportFilters, ReportDrawerLayout, BtnSearch, Nothing)
+            _reportFilterPresentation = New SilaReportFilterPresentation(ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary, ReportFilterDrawer, BtnReportFilters, BtnPinReportFilters, ReportDrawerLayout, BtnSearch, Nothing)
         End If
 
         If _reportFooterPresenter Is Nothing Then
@@ -76,8 +76,8 @@ Partial Public Class FrmItemHaraka
     Public Property SelectedItemName As String
     Public Property SelectedSerialNumber As String
 
-    Private Function CurrentItemFilter() As VelratoItemMasterQueryFilter
-        Return New VelratoItemMasterQueryFilter With {
+    Private Function CurrentItemFilter() As SilaItemMasterQueryFilter
+        Return New SilaItemMasterQueryFilter With {
             .ItemCategoryID = _selectedItemCategoryID,
             .ItemFilterGroupID = If(_itemFilterController Is Nothing, Nothing, _itemFilterController.SelectedGroupID),
             .ItemFilterClassificationID = If(_itemFilterController Is Nothing, Nothing, _itemFilterController.SelectedClassificationID)
@@ -267,7 +267,7 @@ Partial Public Class FrmItemHaraka
         'سماح او منع تعديل المخزن (المنع تجاهل ان يكون المخزن موجود في كرت المستخدم)
         If Not IsNothing(UserDr) AndAlso UserDr("ChangeStore") = 0 Then StoreName.Enabled = False Else StoreName.Enabled = True
 
-        _itemFilterController = New VelratoItemFilterDimensionFilterController(ReportItemGroup, ReportItemClassification, OBJ.SQLconn.ConnectionString, True)
+        _itemFilterController = New SilaItemFilterDimensionFilterController(ReportItemGroup, ReportItemClassification, OBJ.SQLconn.ConnectionString, True)
         _itemFilterController.Refresh()
         Global.PrivaFen.VelratoDimensionUi.ApplyProjectLayoutFilter(ProjectID, ProjectName, ReportLayoutProjectName)
         Global.PrivaFen.VelratoDimensionUi.ApplyBranchLayoutFilter(BranchID, BranchName, ReportLayoutBranchName)

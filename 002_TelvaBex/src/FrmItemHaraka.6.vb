@@ -20,7 +20,7 @@ Partial Public Class FrmItemHaraka
         Try
             Dim barcode As String = XtraInputBox.Show("الـرجـاء إدخـال رقـم الباركود...", "الـبـحـث عـن صنف", "")
             If String.IsNullOrWhiteSpace(barcode) OrElse Not CanEditReportItemSelection() OrElse Not IsCurrentItemSelectionRequest(connectionString, requestRevision) Then Exit Sub
-            filterGuard = VelratoReportFilterPresentation.SuspendInputs(ReportFilterLayout, ReportDrawerLayout, PanelControl1)
+            filterGuard = SilaReportFilterPresentation.SuspendInputs(ReportFilterLayout, ReportDrawerLayout, PanelControl1)
 
             Dim itemId As Long = Await VelratoInventoryReportQueryPolicy.ResolveBarcodeItemIdAsync(barcode)
 

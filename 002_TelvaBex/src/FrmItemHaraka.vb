@@ -55,7 +55,7 @@ Partial Public Class FrmItemHaraka
     ''' assigned before its first use.
     ''' </summary>
     Private _reportFilterPresentation As SilaReportFilterPresentation
-    Private _reportFooterPresenter As SilaInventoryReportFooterPresenter
+    Private _reportFooterPresenter As VelratoInventoryReportFooterPresenter
     ''' <summary>
     ''' Typed only as IDisposable, so through this field the held object can be released but nothing
     ''' else about it can be called.
@@ -81,6 +81,6 @@ Partial Public Class FrmItemHaraka
     Private _itemFilterController As SilaItemFilterDimensionFilterController
     Private Const ReportGridAutoLayoutRowLimit As Integer = 300
     Private Const ItemMovementLayoutVersion As String = "S-C1486"
-    Private _columnPlan As SilaReportColumnPlan
+    Private _columnPlan As VelratoReportColumnPlan
 
 End Class

@@ -195,7 +195,7 @@ SkipSlahiaDate:
 
         LblTitel.Text = SelectedSheetName
         SilaDocumentClassificationBinding.Attach(Me, ClassificationEditor,
-            Function() New SilaDocumentClassificationIdentity("invoice", OBJ.ToDec(FatoraID.Text, Nothing), OBJ.ToDec(DocumentType_Sheet, Nothing)),
+            Function() New VelratoDocumentClassificationIdentity("invoice", OBJ.ToDec(FatoraID.Text, Nothing), OBJ.ToDec(DocumentType_Sheet, Nothing)),
             Function() "",
             Sub(ByVal stored As SilaDocumentClassificationLevel)
             End Sub, FatoraID)

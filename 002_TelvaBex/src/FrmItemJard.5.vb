@@ -91,7 +91,7 @@ Partial Public Class FrmItemJard
                 .GarmetraAmalID = OBJ.ToDec(GarmetraAmalID.Text),
                 .GarmetraAmalHarakaType = OBJ.ToDec(GarmetraAmalHarakaType.SelectedIndex),
                 .CountDate = countDate,
-                .DocumentClassification = If(VelratoDocumentClassification.LabelEnabled() AndAlso OBJ.ToDec(FatoraID.Text) = 0, CType(ClassificationEditor.Level, VelratoDocumentClassificationLevel?), Nothing)
+                .DocumentClassification = If(VelratoDocumentClassification.LabelEnabled() AndAlso OBJ.ToDec(FatoraID.Text) = 0, CType(ClassificationEditor.Level, SilaDocumentClassificationLevel?), Nothing)
             }
 
             Dim saveState As VelratoSaveStatusOperation = SaveStatus.BeginOperation()
@@ -255,7 +255,7 @@ Partial Public Class FrmItemJard
         ' after that scope ends.
         Using SaveStatus.BeginLoading()
             OBJ.ClearControls(Me, "CLEAR")
-            ClassificationEditor.Level = VelratoDocumentClassificationLevel.Normal
+            ClassificationEditor.Level = SilaDocumentClassificationLevel.Normal
             DocumentType.Text = DocumentType_Sheet
             ShiftID.Text = 0
             DocumentDate.EditValue = Now.Date

@@ -104,7 +104,7 @@ Partial Class FrmItemJard
         Me.GroupControl2 = New DevExpress.XtraEditors.GroupControl()
         Me.FatoraGridNote = New DevExpress.XtraEditors.MemoEdit()
         Me.LblTitel = New DevExpress.XtraEditors.LabelControl()
-        Me.SaveStatus = New VelratoSaveStatusBar()
+        Me.SaveStatus = New SilaSaveStatusBar()
         CType(Me.BtnImageEdit, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SidePanelTop.SuspendLayout()
         CType(Me.GroupControl1, System.ComponentModel.ISupportInitialize).BeginInit()

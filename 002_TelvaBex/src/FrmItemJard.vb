@@ -46,7 +46,7 @@ Partial Public Class FrmItemJard
     Friend WithEvents colKmiaJard As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents FatoraGridNote As DevExpress.XtraEditors.MemoEdit
     Friend WithEvents ShiftID As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
 
     Dim _referenceRefused As Boolean
     ''' <summary>

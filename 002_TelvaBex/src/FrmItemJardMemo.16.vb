@@ -69,7 +69,7 @@ Partial Public Class FrmItemJardMemo
         If Not VelratoDocumentKeys.InterceptPrint(Me) Then BtnPrint_Click(Nothing, Nothing)
     End Sub
 
-    Private Async Sub PrintMemo(mode As VelratoItemJardMemoPrintMode)
+    Private Async Sub PrintMemo(mode As SilaItemJardMemoPrintMode)
         Try
             If Not VelratoPermissionEvaluator.CanExecuteResource("inventory.countmemo", "Print", True) Then
                 XtraMessageBox.Show("عذرًا... ليست لديك صلاحية طباعة مذكرة الجرد.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -104,10 +104,10 @@ Partial Public Class FrmItemJardMemo
                     rpt.Name = "RptItemJardMemo"
                     rpt.Bind(data, header, mode, _canViewAmounts, _printGroupByCategory)
                     ' The state mark goes only on the standard memo, not on the blank count sheet.
-                    If mode = VelratoItemJardMemoPrintMode.Standard Then VelratoDocumentStateMark.ApplyToReport(rpt, Me)
+                    If mode = SilaItemJardMemoPrintMode.Standard Then VelratoDocumentStateMark.ApplyToReport(rpt, Me)
                     VelratoReportBranding.Prepare(rpt)
                     rpt.CreateDocument()
-                    Frm.DocumentTitel = If(mode = VelratoItemJardMemoPrintMode.CountSheet, "ورقة العد - ", "مذكرة جرد - ")
+                    Frm.DocumentTitel = If(mode = SilaItemJardMemoPrintMode.CountSheet, "ورقة العد - ", "مذكرة جرد - ")
                     Frm.DocumentNo = header.MemoNumber
                     Frm.docViewer.DocumentSource = rpt
                     Frm.docViewer.Refresh()

@@ -252,12 +252,12 @@ Partial Public Class FrmItemJardMemo
         Return outcome
     End Function
 
-    Private Shared Function BuildBatchLines(chunk As List(Of SaveRequest)) As List(Of VelratoItemJardMemoImportLine)
-        Dim lines As New List(Of VelratoItemJardMemoImportLine)()
+    Private Shared Function BuildBatchLines(chunk As List(Of SaveRequest)) As List(Of SilaItemJardMemoImportLine)
+        Dim lines As New List(Of SilaItemJardMemoImportLine)()
         For index As Integer = 0 To chunk.Count - 1
             Dim request As SaveRequest = chunk(index)
             ' RowNumber is 1-based in chunk order, so three requests give 1, 2, 3.
-            lines.Add(New VelratoItemJardMemoImportLine With {
+            lines.Add(New SilaItemJardMemoImportLine With {
                 .RowNumber = index + 1,
                 .ItemID = request.ItemID,
                 .UnitID = request.UnitID,
@@ -477,7 +477,7 @@ Partial Public Class FrmItemJardMemo
         Using SaveStatus.BeginLoading()
             VelratoDeletedDocumentUi.Apply(Me, False)
             CurrentSessionDeleted = False
-            SavedClassification = VelratoDocumentClassificationLevel.Normal
+            SavedClassification = SilaDocumentClassificationLevel.Normal
             ClassificationEditor.Level = SavedClassification
             DeletedDocumentLable.Visible = False
             SessionID.Text = ""

@@ -196,7 +196,7 @@ Partial Public Class FrmItemJardMemo
         ' العجز أو الزيادة بالوحدة الأساسية.
         If OBJ.ToDec(ItemID.Text, Nothing) = 0 OrElse PhysicalKmia.Text.Trim() = "" Then Exit Sub
 
-        Dim res As SilaInventoryCountResult
+        Dim res As VelratoInventoryCountResult
         Dim resText As String
 
         ' Any calculation failure leaves the status bar unchanged.

@@ -141,7 +141,7 @@ Partial Public Class FrmItemJardMemo
         End If
         ' The classification is sent only when labels are enabled, otherwise Nothing.
         ' SavedClassification is then set to the editor level either way.
-        Dim newSessionID As Long = VelratoItemJardMemoService.CreateSessionWithClassification(OBJ.ToDec(SheetID.Text), OBJ.ToDec(StoreID.Text), OBJ.ToDec(TreeCostID.Text), OBJ.ToDec(ShiftID.Text), "", If(VelratoDocumentClassification.LabelEnabled, CType(ClassificationEditor.Level, VelratoDocumentClassificationLevel?), Nothing))
+        Dim newSessionID As Long = VelratoItemJardMemoService.CreateSessionWithClassification(OBJ.ToDec(SheetID.Text), OBJ.ToDec(StoreID.Text), OBJ.ToDec(TreeCostID.Text), OBJ.ToDec(ShiftID.Text), "", If(VelratoDocumentClassification.LabelEnabled, CType(ClassificationEditor.Level, SilaDocumentClassificationLevel?), Nothing))
         SavedClassification = ClassificationEditor.Level
         SessionID.Text = newSessionID.ToString
         ' Clears every value carried over from the previous session, so approval, document and
@@ -192,7 +192,7 @@ Partial Public Class FrmItemJardMemo
         ClassificationEditor.FlushPending()
         Using SaveStatus.BeginLoading()
             VelratoDeletedDocumentUi.Apply(Me, False)
-            SavedClassification = If(row.Table.Columns.Contains("DocumentClassification"), VelratoDocumentClassification.Parse(row("DocumentClassification")), VelratoDocumentClassificationLevel.Normal)
+            SavedClassification = If(row.Table.Columns.Contains("DocumentClassification"), VelratoDocumentClassification.Parse(row("DocumentClassification")), SilaDocumentClassificationLevel.Normal)
             ClassificationEditor.Level = SavedClassification
             If Not LoadSheetIntoFields(OBJ.ToDec(row("SheetID")), False) Then Return False
             SessionID.Text = OBJ.ToDec(row("JardSessionID")).ToString
@@ -430,7 +430,7 @@ Partial Public Class FrmItemJardMemo
     ''' <summary>
     ''' Three lines joined by vbCrLf. Values use three decimals, e.g. 12.5 prints as "12.500".
     ''' </summary>
-    Private Function BuildReadinessText(result As VelratoItemJardMemoReadinessResult) As String
+    Private Function BuildReadinessText(result As SilaItemJardMemoReadinessResult) As String
         Return "الإجمالي: " & result.TotalCount & " | مجرود: " & result.CountedCount & " | غير مجرود: " & result.UncountedCount & vbCrLf &
                "عجز: " & result.ShortageCount & " بقيمة " & result.TotalShortageValue.ToString("0.000") & " | زيادة: " & result.SurplusCount & " بقيمة " & result.TotalSurplusValue.ToString("0.000") & " | مطابق: " & result.MatchedCount & vbCrLf &
                "حركة بعد العد: " & result.BalanceChangedCount & " | تكلفة صفر: " & result.ZeroCostCount & " | تكلفة سالبة: " & result.NegativeCostCount & " | فروق بلا قيمة: " & result.ZeroValueAdjustmentCount & " | صلاحية ناقصة: " & result.MissingExpiryCount & " | رصيد صلاحية غير موزع: " & result.ExpiryAllocationErrorCount & " | كمية سالبة: " & result.NegativePhysicalCount & " | معامل وحدة غير صالح: " & result.InvalidUnitFactorCount & " | اختلاف رصيد الحركات: " & result.LedgerBalanceErrorCount & " | جرد مرحّل سالب: " & result.NegativeRolledPhysicalCount & " | غير مسموح بالدفتر: " & result.InvalidSheetItemCount
@@ -440,7 +440,7 @@ Partial Public Class FrmItemJardMemo
     ''' Lists only counts above zero. When all are zero the result is "", which means there is no
     ''' accounting warning.
     ''' </summary>
-    Private Function BuildAccountingWarningText(result As VelratoItemJardMemoReadinessResult) As String
+    Private Function BuildAccountingWarningText(result As SilaItemJardMemoReadinessResult) As String
         Dim lines As New List(Of String)()
         If result.ZeroCostCount > 0 Then lines.Add("تكلفة صفرية: " & result.ZeroCostCount)
         If result.ZeroValueAdjustmentCount > 0 Then lines.Add("فروق مخزنية ستُرحل بلا قيمة مالية: " & result.ZeroValueAdjustmentCount)
@@ -451,15 +451,15 @@ Partial Public Class FrmItemJardMemo
     End Function
 
     Private Sub BtnPrint_Click(sender As Object, e As EventArgs) Handles BtnPrint.Click
-        PrintMemo(VelratoItemJardMemoPrintMode.Memo)
+        PrintMemo(SilaItemJardMemoPrintMode.Memo)
     End Sub
 
     Private Sub PrintMemoItem_Click(sender As Object, e As EventArgs) Handles PrintMemoItem.Click
-        PrintMemo(VelratoItemJardMemoPrintMode.Memo)
+        PrintMemo(SilaItemJardMemoPrintMode.Memo)
     End Sub
 
     Private Sub PrintSheetItem_Click(sender As Object, e As EventArgs) Handles PrintSheetItem.Click
-        PrintMemo(VelratoItemJardMemoPrintMode.CountSheet)
+        PrintMemo(SilaItemJardMemoPrintMode.CountSheet)
     End Sub
 
     Private Sub PrintGroupItem_CheckedChanged(sender As Object, e As EventArgs) Handles PrintGroupItem.CheckedChanged

@@ -209,7 +209,7 @@ Partial Public Class FrmItemJardMemo
     Private Async Sub FrmItemJardMemo_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         SilaDocumentStateMark.Attach(Me, GridControl1, LblTitel, New Control() {DeletedDocumentLable})
         SilaDocumentClassificationBinding.Attach(Me, ClassificationEditor,
-            Function() New SilaDocumentClassificationIdentity("countmemo", CLng(TelvaBexModule.OBJ.ToDec(SessionID.Text, Nothing)), 0),
+            Function() New VelratoDocumentClassificationIdentity("countmemo", CLng(TelvaBexModule.OBJ.ToDec(SessionID.Text, Nothing)), 0),
             Function() If(CurrentSessionDeleted, "المستند محذوف.", ""),
             Sub(stored) SavedClassification = stored,
             New Control() {SessionID, SessionStatusName, DeletedDocumentLable})

@@ -123,7 +123,7 @@ Partial Class FrmItemJardMemo
         Me.BtnAutoUncounted = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnAutoNegative = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnAutoZero = New DevExpress.XtraEditors.SimpleButton()
-        Me.SaveStatus = New VelratoSaveStatusBar()
+        Me.SaveStatus = New SilaSaveStatusBar()
         Me.HiddenFields = New System.Windows.Forms.Panel()
         Me.SheetID = New DevExpress.XtraEditors.TextEdit()
         Me.StoreID = New DevExpress.XtraEditors.TextEdit()

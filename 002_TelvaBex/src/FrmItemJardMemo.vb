@@ -37,7 +37,7 @@ Partial Public Class FrmItemJardMemo
     Friend WithEvents BtnAutoUncounted As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents BtnAutoNegative As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents BtnAutoZero As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
     Friend WithEvents HiddenFields As System.Windows.Forms.Panel
     Friend WithEvents SheetID As DevExpress.XtraEditors.TextEdit
     Friend WithEvents StoreID As DevExpress.XtraEditors.TextEdit
@@ -72,13 +72,13 @@ Partial Public Class FrmItemJardMemo
     ''' make that distinction, so its 0 default looks the same as an ID of 0.
     ''' </summary>
     Private SelectedJardFilterCategoryID As Long?
-    Private JardFilterController As VelratoItemFilterDimensionFilterController
+    Private JardFilterController As SilaItemFilterDimensionFilterController
 
     Private _noBook As Boolean
     Private _canCreateBook As Boolean
 
     Private DraftCancelIcon As SvgImage
-    Private SavedClassification As VelratoDocumentClassificationLevel
+    Private SavedClassification As SilaDocumentClassificationLevel
     Private _positionNo As Long, _positionTotal As Long
 
     Private _rows As DataTable

@@ -70,7 +70,7 @@ Public Class FrmLabMahlol
         lab_mahlol_name.Select()
     End Sub
     Private Sub BtnPrint_Click(sender As Object, e As EventArgs) Handles BtnPrint.Click
-        Dim ReportInfo As New SilaReportFrameInfo With {.Title = "محاليل المعمل", .PrintedBy = Convert.ToString(UserCaption), .PrintedAt = Now}
+        Dim ReportInfo As New VelratoReportFrameInfo With {.Title = "محاليل المعمل", .PrintedBy = Convert.ToString(UserCaption), .PrintedAt = Now}
         SilaGridPrint.ShowPreview(GridView1.GridControl, ReportInfo)
         SetUserHistory(0, 0, "طباعة تقرير", "طباعة [ " & Me.Text & " ]  عند الساعة: " & Now & " ")
     End Sub

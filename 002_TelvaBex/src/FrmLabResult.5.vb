@@ -55,8 +55,8 @@ Partial Public Class FrmLabResult
     ''' Builds the print header from the current filter controls. A line is added only for each
     ''' filter that is set, always in the order clinic, doctor, date, period, view.
     ''' </summary>
-    Private Function BuildWaitListPrintFrame() As SilaReportFrameInfo
-        Dim frame As New SilaReportFrameInfo() With {
+    Private Function BuildWaitListPrintFrame() As VelratoReportFrameInfo
+        Dim frame As New VelratoReportFrameInfo() With {
             .Title = "قائمة انتظار المعمل",
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

@@ -138,8 +138,8 @@ Partial Public Class FrmLogin
         Return migrationConnectionString
     End Function
 
-    Private Function BuildItemMasterMigrationRuntimeOptions() As SilaItemMasterMigrationRuntimeOptions
-        Return New SilaItemMasterMigrationRuntimeOptions() With {
+    Private Function BuildItemMasterMigrationRuntimeOptions() As VelratoItemMasterMigrationRuntimeOptions
+        Return New VelratoItemMasterMigrationRuntimeOptions() With {
             .StartupPath = Application.StartupPath,
             .ExecutablePath = Application.ExecutablePath,
             .RequiredAssemblyPaths = New String() {
@@ -160,14 +160,14 @@ Partial Public Class FrmLogin
         }
     End Function
 
-    Private Function PrepareItemMasterMigrationBackupPath(request As SilaItemMasterMigrationStartupRequest) As SilaItemMasterBackupPathResult
+    Private Function PrepareItemMasterMigrationBackupPath(request As SilaItemMasterMigrationStartupRequest) As VelratoItemMasterBackupPathResult
         Dim backupPath As String = ""
         Dim diagnostic As String = ""
         If SilaBackupFolderService.BuildBestEffortMigrationBackupPath("_BeforeDatabaseUpdate_", backupPath, diagnostic) Then
-            Return New SilaItemMasterBackupPathResult() With {.Succeeded = True, .BackupPath = backupPath}
+            Return New VelratoItemMasterBackupPathResult() With {.Succeeded = True, .BackupPath = backupPath}
         End If
         ' A backup folder failure returns an empty user message and keeps only the diagnostic.
-        Return New SilaItemMasterBackupPathResult() With {
+        Return New VelratoItemMasterBackupPathResult() With {
             .Succeeded = False,
             .UserMessage = "",
             .Diagnostic = diagnostic

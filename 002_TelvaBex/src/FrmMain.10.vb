@@ -111,7 +111,7 @@ Partial Public Class FrmMain
             End If
         End If
 
-        Dim moduleDefinition As SilaWorkspaceModuleDefinition = Nothing
+        Dim moduleDefinition As VelratoWorkspaceModuleDefinition = Nothing
         If Not String.IsNullOrWhiteSpace(_workspaceLiteActiveModuleKey) AndAlso
            WorkspaceModules.TryGetValue(_workspaceLiteActiveModuleKey, moduleDefinition) AndAlso
            moduleDefinition IsNot Nothing AndAlso
@@ -149,7 +149,7 @@ Partial Public Class FrmMain
         RibbonControl1.Visible = True
         RibbonVisibility = RibbonVisibility.Hidden
     End Sub
-    Private Sub ApplyWorkspaceLiteRibbonProjection(moduleDefinition As SilaWorkspaceModuleDefinition)
+    Private Sub ApplyWorkspaceLiteRibbonProjection(moduleDefinition As VelratoWorkspaceModuleDefinition)
         If moduleDefinition Is Nothing OrElse RibbonControl1 Is Nothing OrElse _workspaceLiteApplyingProjection Then
             Exit Sub
         End If
@@ -309,7 +309,7 @@ Partial Public Class FrmMain
         If _workspaceContentTransitionCoordinator Is Nothing OrElse
            _workspaceContentTransitionOwner IsNot workspaceSurface Then
             _workspaceContentTransitionOwner = workspaceSurface
-            _workspaceContentTransitionCoordinator = New SilaWorkspaceNavigationTransitionCoordinator(workspaceSurface, True)
+            _workspaceContentTransitionCoordinator = New VelratoWorkspaceNavigationTransitionCoordinator(workspaceSurface, True)
         End If
 
         Return _workspaceContentTransitionCoordinator.BeginTransition()

@@ -25,7 +25,7 @@ Imports TelvaBex.Payrolls
 
 Partial Public Class FrmMain
     Inherits DevExpress.XtraBars.Ribbon.RibbonForm
-    Private Function TryExecuteWorkspaceRegisterCommand(ownerForm As Form, command As SilaWorkspaceCommandDefinition) As Boolean
+    Private Function TryExecuteWorkspaceRegisterCommand(ownerForm As Form, command As VelratoWorkspaceCommandDefinition) As Boolean
         ' False means the command was not handled here.
         If Not UseSilaWorkspace OrElse command Is Nothing OrElse command.SourceItem Is Nothing Then
             Return False
@@ -215,16 +215,16 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub OpenWorkspaceTreasuryRegister(ownerForm As Form, preferredDocumentType As Integer)
-        Dim receiptProfile As SilaWorkspaceReceiptProfile
+        Dim receiptProfile As VelratoWorkspaceReceiptProfile
         ' Only 9 selects payments, and only 12, 11 or 1011 select settlements. Any other value,
         ' including 8 and 0, gives collections.
         Select Case preferredDocumentType
             Case 9
-                receiptProfile = SilaWorkspaceReceiptProfile.CreatePayments()
+                receiptProfile = VelratoWorkspaceReceiptProfile.CreatePayments()
             Case 12, 11, 1011
-                receiptProfile = SilaWorkspaceReceiptProfile.CreateSettlements()
+                receiptProfile = VelratoWorkspaceReceiptProfile.CreateSettlements()
             Case Else
-                receiptProfile = SilaWorkspaceReceiptProfile.CreateCollections()
+                receiptProfile = VelratoWorkspaceReceiptProfile.CreateCollections()
         End Select
         Dim documentTypes As New List(Of Integer)
         Dim workspaceCommands As New List(Of SilaWorkspaceRibbonCommand)

@@ -143,7 +143,7 @@ Partial Public Class FrmMain
 
         Dim displayOwner = ownerForm
 
-        If UseVelratoWorkspace AndAlso TypeOf frm IsNot IVelratoWorkspaceModuleRoot Then
+        If UseVelratoWorkspace AndAlso TypeOf frm IsNot ISilaWorkspaceModuleRoot Then
             Dim selectedFloatingRoot = GetSelectedWorkspaceRoot()
             ' A command started within the last 4 seconds takes priority over the selected tab, so
             ' its window joins the module that issued it.
@@ -442,7 +442,7 @@ Partial Public Class FrmMain
         VelratoWorkspacePerformanceTrace.StopUiMonitoring()
 
         For Each frm In _workspaceModuleForms.ToArray()
-            Dim lifecycle = TryCast(frm, IVelratoWorkspaceModuleLifecycle)
+            Dim lifecycle = TryCast(frm, ISilaWorkspaceModuleLifecycle)
             If lifecycle IsNot Nothing Then
                 lifecycle.CancelPendingLoads()
             End If
@@ -568,19 +568,19 @@ Partial Public Class FrmMain
     Private Sub ActivateWorkspaceModuleView(frm As Form)
         If frm Is Nothing OrElse frm.IsDisposed Then Exit Sub
         ' A form implementing both interfaces only gets the lifecycle Activate.
-        Dim lifecycleModule = TryCast(frm, IVelratoWorkspaceModuleLifecycle)
+        Dim lifecycleModule = TryCast(frm, ISilaWorkspaceModuleLifecycle)
         If lifecycleModule IsNot Nothing Then
             lifecycleModule.Activate()
             Exit Sub
         End If
 
-        Dim legacyModule = TryCast(frm, IVelratoWorkspaceActivatableModule)
+        Dim legacyModule = TryCast(frm, ISilaWorkspaceActivatableModule)
         If legacyModule IsNot Nothing Then legacyModule.ActivateWorkspaceView()
     End Sub
 
     Private Shared Sub DeactivateWorkspaceModuleView(frm As Form)
         If frm Is Nothing OrElse frm.IsDisposed Then Exit Sub
-        Dim lifecycleModule = TryCast(frm, IVelratoWorkspaceModuleLifecycle)
+        Dim lifecycleModule = TryCast(frm, ISilaWorkspaceModuleLifecycle)
         If lifecycleModule Is Nothing Then Exit Sub
         lifecycleModule.Deactivate()
     End Sub
@@ -625,7 +625,7 @@ Partial Public Class FrmMain
     End Function
 
     Private Shared Function GetWorkspaceModuleDefinition(rootForm As Form) As VelratoWorkspaceModuleDefinition
-        Dim moduleRoot = TryCast(rootForm, IVelratoWorkspaceModuleRoot)
+        Dim moduleRoot = TryCast(rootForm, ISilaWorkspaceModuleRoot)
         If moduleRoot IsNot Nothing Then Return moduleRoot.ModuleDefinition
 
         Return Nothing

@@ -406,7 +406,7 @@ Partial Public Class FrmMain
     ''' <summary>
     ''' Keeps route.Copy() rather than the caller's object. Nothing clears the route.
     ''' </summary>
-    Friend Sub SetWorkspaceCurrentRoute(ByVal route As VelratoWorkspaceRouteDescriptor)
+    Friend Sub SetWorkspaceCurrentRoute(ByVal route As SilaWorkspaceRouteDescriptor)
         _workspaceCurrentRoute = If(route Is Nothing, Nothing, route.Copy())
         UpdateWorkspaceShortcutAction()
     End Sub
@@ -422,21 +422,21 @@ Partial Public Class FrmMain
         End If
         If String.IsNullOrWhiteSpace(sourceCommandName) Then Exit Sub
 
-        SetWorkspaceCurrentRoute(New VelratoWorkspaceRouteDescriptor With {.TargetKind = VelratoWorkspaceShortcutTargetKind.DocumentBook, .ModuleKey = definition.Key, .SourceCommandName = sourceCommandName, .DocumentType = documentType, .SheetID = sheetID})
+        SetWorkspaceCurrentRoute(New SilaWorkspaceRouteDescriptor With {.TargetKind = VelratoWorkspaceShortcutTargetKind.DocumentBook, .ModuleKey = definition.Key, .SourceCommandName = sourceCommandName, .DocumentType = documentType, .SheetID = sheetID})
     End Sub
 
     Friend Sub SetWorkspaceCommandRoute(ByVal ownerForm As Form, ByVal sourceCommandName As String, ByVal targetKind As VelratoWorkspaceShortcutTargetKind, Optional ByVal documentType As Integer = 0)
         Dim definition = GetWorkspaceModuleForOwner(ownerForm)
         If definition Is Nothing OrElse String.IsNullOrWhiteSpace(sourceCommandName) Then Exit Sub
 
-        SetWorkspaceCurrentRoute(New VelratoWorkspaceRouteDescriptor With {
+        SetWorkspaceCurrentRoute(New SilaWorkspaceRouteDescriptor With {
             .TargetKind = targetKind,
             .ModuleKey = definition.Key,
             .SourceCommandName = sourceCommandName.Trim(),
             .DocumentType = documentType})
     End Sub
 
-    Private Sub RegisterWorkspaceRoute(ByVal frm As Form, ByVal route As VelratoWorkspaceRouteDescriptor)
+    Private Sub RegisterWorkspaceRoute(ByVal frm As Form, ByVal route As SilaWorkspaceRouteDescriptor)
         ' Invalid routes are never stored.
         If frm Is Nothing OrElse route Is Nothing OrElse Not route.IsValid Then Exit Sub
         _workspaceRoutes(frm) = route.Copy()
@@ -446,15 +446,15 @@ Partial Public Class FrmMain
     ''' A stored valid route wins. Otherwise the module definition's route is used and cached for
     ''' this form.
     ''' </summary>
-    Private Function WorkspaceRouteForForm(ByVal frm As Form) As VelratoWorkspaceRouteDescriptor
+    Private Function WorkspaceRouteForForm(ByVal frm As Form) As SilaWorkspaceRouteDescriptor
         If frm Is Nothing OrElse frm.IsDisposed Then Return Nothing
 
-        Dim storedRoute As VelratoWorkspaceRouteDescriptor = Nothing
+        Dim storedRoute As SilaWorkspaceRouteDescriptor = Nothing
         If _workspaceRoutes.TryGetValue(frm, storedRoute) AndAlso storedRoute IsNot Nothing AndAlso storedRoute.IsValid Then
             Return storedRoute.Copy()
         End If
 
-        Dim moduleRoot = TryCast(frm, IVelratoWorkspaceModuleRoot)
+        Dim moduleRoot = TryCast(frm, ISilaWorkspaceModuleRoot)
         If moduleRoot IsNot Nothing AndAlso moduleRoot.ModuleDefinition IsNot Nothing Then
             storedRoute = moduleRoot.ModuleDefinition.Route
             RegisterWorkspaceRoute(frm, storedRoute)
@@ -469,7 +469,7 @@ Partial Public Class FrmMain
         ' Without a registered root, the owner form itself is checked as a module root.
         If root Is Nothing Then root = ownerForm
 
-        Dim moduleRoot = TryCast(root, IVelratoWorkspaceModuleRoot)
+        Dim moduleRoot = TryCast(root, ISilaWorkspaceModuleRoot)
         If moduleRoot IsNot Nothing AndAlso moduleRoot.ModuleDefinition IsNot Nothing Then
             Return moduleRoot.ModuleDefinition
         End If
@@ -483,8 +483,8 @@ Partial Public Class FrmMain
     ''' DocumentBook target; execute permission is denied; no command or ribbon item exists; or its
     ''' sheet is not allowed or no longer matches.
     ''' </summary>
-    Private Function ResolveWorkspaceShortcut(ByVal storedShortcut As VelratoWorkspaceShortcutDefinition,
-                                              Optional ByVal authorizationCache As IDictionary(Of String, VelratoWorkspaceAuthorizationSnapshot) = Nothing) As VelratoWorkspaceShortcutDefinition
+    Private Function ResolveWorkspaceShortcut(ByVal storedShortcut As SilaWorkspaceShortcutDefinition,
+                                              Optional ByVal authorizationCache As IDictionary(Of String, SilaWorkspaceAuthorizationSnapshot) = Nothing) As SilaWorkspaceShortcutDefinition
         If storedShortcut Is Nothing OrElse storedShortcut.Route Is Nothing OrElse Not storedShortcut.Route.IsValid Then Return Nothing
 
         Dim route = storedShortcut.Route
@@ -495,7 +495,7 @@ Partial Public Class FrmMain
         End If
 
         Dim moduleDefinition = ResolveWorkspaceShortcutModule(route)
-        Dim moduleAccess As VelratoWorkspaceAuthorizationSnapshot = Nothing
+        Dim moduleAccess As SilaWorkspaceAuthorizationSnapshot = Nothing
         If Not storedShortcut.IsGroupShortcut AndAlso moduleDefinition IsNot Nothing Then
             ' Authorization is looked up once per module key per cache. Group shortcuts skip the
             ' module authorization lookup.
@@ -510,7 +510,7 @@ Partial Public Class FrmMain
 
         ' Falls back to the raw module key when the module cannot be resolved.
         Dim moduleCaption = If(moduleDefinition Is Nothing, route.ModuleKey, moduleDefinition.Caption)
-        Dim resolved As New VelratoWorkspaceShortcutDefinition With {
+        Dim resolved As New SilaWorkspaceShortcutDefinition With {
             .WorkspaceShortcutID = storedShortcut.WorkspaceShortcutID,
             .IsGroupShortcut = storedShortcut.IsGroupShortcut,
             .UserNo = storedShortcut.UserNo,
@@ -555,7 +555,7 @@ Partial Public Class FrmMain
         Return resolved
     End Function
 
-    Private Function ResolveWorkspaceShortcutModule(ByVal route As VelratoWorkspaceRouteDescriptor) As VelratoWorkspaceModuleDefinition
+    Private Function ResolveWorkspaceShortcutModule(ByVal route As SilaWorkspaceRouteDescriptor) As VelratoWorkspaceModuleDefinition
         If route Is Nothing Then Return Nothing
         Dim definition = GetWorkspaceCatalogModule(route.ModuleKey)
         If definition Is Nothing AndAlso Not String.IsNullOrWhiteSpace(route.SourceCommandName) Then

@@ -123,7 +123,7 @@ Partial Public Class FrmMain
         Return Nothing
     End Function
 
-    Private Sub ExecuteWorkspaceShortcut(ByVal shortcut As VelratoWorkspaceShortcutDefinition)
+    Private Sub ExecuteWorkspaceShortcut(ByVal shortcut As SilaWorkspaceShortcutDefinition)
         Dim resolved = ResolveWorkspaceShortcut(shortcut, Nothing)
         If resolved Is Nothing Then
             Return
@@ -159,7 +159,7 @@ Partial Public Class FrmMain
         End Select
     End Sub
 
-    Private Function CreateWorkspaceShortcutCommandDefinition(ByVal moduleDefinition As VelratoWorkspaceModuleDefinition, ByVal route As VelratoWorkspaceRouteDescriptor) As VelratoWorkspaceCommandDefinition
+    Private Function CreateWorkspaceShortcutCommandDefinition(ByVal moduleDefinition As VelratoWorkspaceModuleDefinition, ByVal route As SilaWorkspaceRouteDescriptor) As VelratoWorkspaceCommandDefinition
         If route Is Nothing Then
             Return Nothing
         End If
@@ -221,7 +221,7 @@ Partial Public Class FrmMain
         End Try
     End Function
 
-    Private Sub ExecuteWorkspaceShortcutReport(ByVal route As VelratoWorkspaceRouteDescriptor)
+    Private Sub ExecuteWorkspaceShortcutReport(ByVal route As SilaWorkspaceRouteDescriptor)
         If route Is Nothing Then
             Return
         End If
@@ -294,7 +294,7 @@ Partial Public Class FrmMain
         Return String.Empty
     End Function
 
-    Private Sub ExecuteWorkspaceDocumentBook(ByVal route As VelratoWorkspaceRouteDescriptor, ByVal caption As String)
+    Private Sub ExecuteWorkspaceDocumentBook(ByVal route As SilaWorkspaceRouteDescriptor, ByVal caption As String)
         ' Both a positive document type and a positive sheet ID are required; otherwise nothing
         ' opens.
         If route Is Nothing OrElse route.DocumentType <= 0 OrElse route.SheetID <= 0 Then
@@ -430,18 +430,18 @@ Partial Public Class FrmMain
     ''' Builds a temporary shortcut for the current user from the current route. An invalid or
     ''' missing route gives Nothing.
     ''' </summary>
-    Private Function ResolveCurrentWorkspaceShortcut() As VelratoWorkspaceShortcutDefinition
+    Private Function ResolveCurrentWorkspaceShortcut() As SilaWorkspaceShortcutDefinition
         If _workspaceCurrentRoute Is Nothing OrElse Not _workspaceCurrentRoute.IsValid Then
             Return Nothing
         End If
 
-        Return ResolveWorkspaceShortcut(New VelratoWorkspaceShortcutDefinition With {
+        Return ResolveWorkspaceShortcut(New SilaWorkspaceShortcutDefinition With {
             .UserNo = VelratoWorkspaceAuthorizationService.CurrentUserNumber(),
             .Route = _workspaceCurrentRoute.Copy()
         }, Nothing)
     End Function
 
-    Private Sub workspaceHome_ShortcutRequested(shortcut As VelratoWorkspaceShortcutDefinition) Handles workspaceHome.ShortcutRequested
+    Private Sub workspaceHome_ShortcutRequested(shortcut As SilaWorkspaceShortcutDefinition) Handles workspaceHome.ShortcutRequested
         ExecuteWorkspaceShortcut(shortcut)
     End Sub
 

@@ -41,7 +41,7 @@ Partial Public Class FrmMain
 
     'Required by the Windows Form Designer
 
-    Private Shared Function IsWorkspaceDirectAdministrationCommand(command As SilaWorkspaceCommandDefinition) As Boolean
+    Private Shared Function IsWorkspaceDirectAdministrationCommand(command As VelratoWorkspaceCommandDefinition) As Boolean
         If command Is Nothing Then
             Return False
         End If
@@ -56,7 +56,7 @@ Partial Public Class FrmMain
         End Select
     End Function
 
-    Private Shared Function IsWorkspaceDashboardCommandModule(moduleDefinition As SilaWorkspaceModuleDefinition) As Boolean
+    Private Shared Function IsWorkspaceDashboardCommandModule(moduleDefinition As VelratoWorkspaceModuleDefinition) As Boolean
         If moduleDefinition Is Nothing Then
             Return False
         End If
@@ -207,7 +207,7 @@ Partial Public Class FrmMain
         OpenFormInMainTab(frm, BarQaidHaraka.Caption, ownerForm, Nothing)
     End Sub
 
-    Private Sub OpenWorkspaceReceiptDashboard(profile As SilaWorkspaceReceiptProfile)
+    Private Sub OpenWorkspaceReceiptDashboard(profile As VelratoWorkspaceReceiptProfile)
         ' A profile without document types opens nothing, so an empty profile never produces a
         ' blank dashboard.
         If profile Is Nothing OrElse profile.DocumentTypes Is Nothing OrElse profile.DocumentTypes.Length = 0 Then
@@ -361,7 +361,7 @@ Partial Public Class FrmMain
     ''' Returns Nothing when the owner is not a module hub or has no dashboard. Callers then pass no
     ''' initial period.
     ''' </summary>
-    Private Shared Function WorkspaceHubPeriod(ownerForm As Forms.Form) As SilaWorkspaceDateRangeSelection
+    Private Shared Function WorkspaceHubPeriod(ownerForm As Forms.Form) As VelratoWorkspaceDateRangeSelection
         Dim hub = TryCast(ownerForm, FrmWorkspaceModuleHub)
         If hub Is Nothing OrElse hub.moduleDashboard Is Nothing Then Return Nothing
         Return hub.moduleDashboard.CurrentDateRangeSelection
@@ -375,7 +375,7 @@ Partial Public Class FrmMain
         SetWorkspaceCommandRoute(ownerForm, BarEsalHaraka.Name, SilaWorkspaceShortcutTargetKind.Report, 0)
         ' The profile comes from the module type string, not from the owner dashboard. An unknown
         ' type silently reports on collection document types.
-        Dim profile As SilaWorkspaceReceiptProfile = GetReceiptProfile(moduleType)
+        Dim profile As VelratoWorkspaceReceiptProfile = GetReceiptProfile(moduleType)
         Dim frm As New FrmEsalHaraka With {
             .WorkspaceDocumentTypes = profile.DocumentTypes,
             .WorkspaceLoadAllSheets = True,
@@ -391,17 +391,17 @@ Partial Public Class FrmMain
     ''' Any unmatched or null module type falls back to the collections profile. The comparisons
     ''' ignore case, so "payments" and "Payments" give the same profile.
     ''' </summary>
-    Private Shared Function GetReceiptProfile(moduleType As String) As SilaWorkspaceReceiptProfile
+    Private Shared Function GetReceiptProfile(moduleType As String) As VelratoWorkspaceReceiptProfile
         If String.Equals(moduleType, PaymentsModuleType, System.StringComparison.OrdinalIgnoreCase) Then
-            Return SilaWorkspaceReceiptProfile.CreatePayments()
+            Return VelratoWorkspaceReceiptProfile.CreatePayments()
         End If
         If String.Equals(moduleType, SettlementsModuleType, System.StringComparison.OrdinalIgnoreCase) Then
-            Return SilaWorkspaceReceiptProfile.CreateSettlements()
+            Return VelratoWorkspaceReceiptProfile.CreateSettlements()
         End If
         If String.Equals(moduleType, "ForeignCurrency", System.StringComparison.OrdinalIgnoreCase) Then
-            Return SilaWorkspaceReceiptProfile.CreateForeignCurrency()
+            Return VelratoWorkspaceReceiptProfile.CreateForeignCurrency()
         End If
-        Return SilaWorkspaceReceiptProfile.CreateCollections()
+        Return VelratoWorkspaceReceiptProfile.CreateCollections()
     End Function
 
     Private Sub FrmWorkspaceReceipt_EsalRequested(ownerForm As Forms.Form, formTypeNumber As Integer, formTitle As String, selectedEsalID As Long, selectedDocumentTypeSheet As Integer)
@@ -467,7 +467,7 @@ Partial Public Class FrmMain
         FrmWorkspaceSales_ReportRequested(ownerForm, documentType)
     End Sub
 
-    Private Sub FrmWorkspaceCommandRequested(ownerForm As Forms.Form, command As SilaWorkspaceCommandDefinition)
+    Private Sub FrmWorkspaceCommandRequested(ownerForm As Forms.Form, command As VelratoWorkspaceCommandDefinition)
         If command Is Nothing OrElse command.Route Is Nothing Then
             Exit Sub
         End If

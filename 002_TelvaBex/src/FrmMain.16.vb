@@ -10,7 +10,7 @@ Partial Public Class FrmMain
     ''' getter adds no check of its own and returns whatever _shellDisplayState holds at the moment
     ''' of the call.
     ''' </summary>
-    Public ReadOnly Property ShellDisplayState As VelratoMainShellDisplayState
+    Public ReadOnly Property ShellDisplayState As SilaMainShellDisplayState
         Get
             Return _shellDisplayState
         End Get

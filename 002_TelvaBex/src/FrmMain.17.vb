@@ -50,11 +50,11 @@ Imports DevExpress.XtraScheduler.Outlook
 Partial Public Class FrmMain
     Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
-    Private ReadOnly Property MainShellTransitionCoordinator As SilaWorkspaceNavigationTransitionCoordinator
+    Private ReadOnly Property MainShellTransitionCoordinator As VelratoWorkspaceNavigationTransitionCoordinator
         Get
             ' Created on first use.
             If _mainShellTransitionCoordinator Is Nothing Then
-                _mainShellTransitionCoordinator = New SilaWorkspaceNavigationTransitionCoordinator(Me, True)
+                _mainShellTransitionCoordinator = New VelratoWorkspaceNavigationTransitionCoordinator(Me, True)
             End If
             Return _mainShellTransitionCoordinator
         End Get

@@ -373,12 +373,12 @@ Partial Public Class FrmMain
         VelratoWorkspacePerformanceTrace.SetMainFormForMonitoring(Me)
 
         ' In the Uninitialized state, Load only starts the layout menu helper and monitoring.
-        If _shellDisplayState <> VelratoMainShellDisplayState.Uninitialized Then
+        If _shellDisplayState <> SilaMainShellDisplayState.Uninitialized Then
             ' A prepared and already authenticated session only refreshes branding. The Classic
             ' shell also applies classic branding and returns here.
             If AtomicSessionPrepared AndAlso AuthenticatedSessionInitialized Then
                 ConfigureProductBranding()
-                If _shellDisplayState = VelratoMainShellDisplayState.Classic Then
+                If _shellDisplayState = SilaMainShellDisplayState.Classic Then
                     ApplyClassicBrandingVisibility()
                     Return
                 End If
@@ -556,7 +556,7 @@ Partial Public Class FrmMain
         ' All shell changes below are made within one transition scope, which is disposed when it
         ' ends.
         Using BeginMainShellTransition()
-            _shellDisplayState = VelratoMainShellDisplayState.PreLogin
+            _shellDisplayState = SilaMainShellDisplayState.PreLogin
             UseVelratoWorkspace = False
             CloseWorkspaceActiveModule()
             ApplyWorkspaceRibbonChrome(False)

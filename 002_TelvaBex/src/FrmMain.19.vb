@@ -71,7 +71,7 @@ Partial Public Class FrmMain
         DeferredUserServicesStarted = False
         FixedAssetAutoDepreciationChecked = False
         ShiftExitPromptHandled = False
-        SilaSessionContext.Clear()
+        VelratoSessionContext.Clear()
         SilaWorkspaceAuthorizationService.InvalidateDataScopeCache()
         SilaBranchSession.Reset()
         InvalidateWorkspaceShortcutSession()
@@ -369,16 +369,16 @@ Partial Public Class FrmMain
         ' The session key is captured now. Deferred work is dropped if a logout or user switch
         ' changes the key during the delay, and the key is checked again on the UI thread before
         ' any work runs.
-        Dim startupSessionKey = SilaSessionContext.Current.CacheKey
+        Dim startupSessionKey = VelratoSessionContext.Current.CacheKey
         BeginInvoke(New Action(
             Sub()
                 Task.Delay(TimeSpan.FromSeconds(SilaWorkspacePerformanceOptions.DeferredStartupDelaySeconds)).ContinueWith(
                     Sub(scheduled)
                         ' The continuation runs on the UI synchronization context.
-                        If scheduled.IsFaulted OrElse scheduled.IsCanceled OrElse IsDisposed OrElse Not String.Equals(SilaSessionContext.Current.CacheKey, startupSessionKey, StringComparison.Ordinal) OrElse CType(IsHandleCreated, Boolean?) <> True Then Return
+                        If scheduled.IsFaulted OrElse scheduled.IsCanceled OrElse IsDisposed OrElse Not String.Equals(VelratoSessionContext.Current.CacheKey, startupSessionKey, StringComparison.Ordinal) OrElse CType(IsHandleCreated, Boolean?) <> True Then Return
                         BeginInvoke(New Action(
                             Sub()
-                                If IsDisposed OrElse Not String.Equals(SilaSessionContext.Current.CacheKey, startupSessionKey, StringComparison.Ordinal) Then Return
+                                If IsDisposed OrElse Not String.Equals(VelratoSessionContext.Current.CacheKey, startupSessionKey, StringComparison.Ordinal) Then Return
                                 ScheduleDeferredStartupWork()
                                 ' The residency pass runs only when the configured pass count is
                                 ' positive.
@@ -387,7 +387,7 @@ Partial Public Class FrmMain
                                     Skip_Sidebar = SilaWorkspaceSidebarViewmodule.ApplyNavigationDrivenResidency( _
                                         workspaceHome, TelvaBexModule.OBJ.SQLconn.ConnectionString, _
                                         CLng(TelvaBexModule.OBJ.ToDec(TelvaBexModule.User)), False, True, _
-                                        Function() Not Me.IsDisposed AndAlso String.Equals(SilaSessionContext.Current.CacheKey, startupSessionKey, StringComparison.Ordinal))
+                                        Function() Not Me.IsDisposed AndAlso String.Equals(VelratoSessionContext.Current.CacheKey, startupSessionKey, StringComparison.Ordinal))
                                 End If
                                 AutoDepreciationFixedAsset()
                             End Sub))

@@ -102,7 +102,7 @@ Partial Public Class FrmMain
         ' This needs the health item, so it does nothing until the Shown setup has run, and it
         ' builds the branch items only once.
         If _branchItems IsNot Nothing OrElse _connectionHealthItem Is Nothing Then Return
-        _branchItems = New SilaBranchStatusItems(RibbonControl1, RibbonStatusBar1)
+        _branchItems = New VelratoBranchStatusItems(RibbonControl1, RibbonStatusBar1)
         AddHandler _branchItems.Status.ItemClick, AddressOf BranchStatusClick
         AddHandler _branchItems.SyncItem.ItemClick, AddressOf BranchSyncClick
         AddHandler SilaBranchMailboxTransport.AnswersApplied, AddressOf BranchMailboxAnswersApplied

@@ -308,9 +308,9 @@ Partial Public Class FrmMain
         Next
         Return True
     End Function
-    Private Function BuildWorkspaceCommandGroup(group As DevExpress.XtraBars.Ribbon.RibbonPageGroup) As SilaWorkspaceCommandGroupDefinition
+    Private Function BuildWorkspaceCommandGroup(group As DevExpress.XtraBars.Ribbon.RibbonPageGroup) As VelratoWorkspaceCommandGroupDefinition
         If Not IsWorkspaceRibbonGroupAvailable(group) Then Return Nothing
-        Dim commandGroup As New SilaWorkspaceCommandGroupDefinition With {
+        Dim commandGroup As New VelratoWorkspaceCommandGroupDefinition With {
             .Key = group.Name,
             .Caption = group.Text
         }
@@ -321,7 +321,7 @@ Partial Public Class FrmMain
             If item Is Nothing OrElse Not CanUseWorkspaceRibbonItem(item) OrElse TypeOf item Is DevExpress.XtraBars.BarStaticItem Then Continue For
             Dim commandCaption = (If(item.Caption, String.Empty)).Trim()
             If commandCaption.Length = 0 Then Continue For
-            commandGroup.Commands.Add(New SilaWorkspaceCommandDefinition With {
+            commandGroup.Commands.Add(New VelratoWorkspaceCommandDefinition With {
                 .Key = item.Name,
                 .Caption = commandCaption,
                 .Description = group.Text,
@@ -333,8 +333,8 @@ Partial Public Class FrmMain
         ' Returns Nothing instead of an empty group so that callers can drop it.
         Return If(commandGroup.Commands.Count = 0, Nothing, commandGroup)
     End Function
-    Private Sub AddWorkspaceModule(modules As List(Of SilaWorkspaceModuleDefinition), moduleKey As String, caption As String, sourceItem As DevExpress.XtraBars.BarItem, ParamArray sourceGroups() As DevExpress.XtraBars.Ribbon.RibbonPageGroup)
-        Dim moduleDefinition As New SilaWorkspaceModuleDefinition With {
+    Private Sub AddWorkspaceModule(modules As List(Of VelratoWorkspaceModuleDefinition), moduleKey As String, caption As String, sourceItem As DevExpress.XtraBars.BarItem, ParamArray sourceGroups() As DevExpress.XtraBars.Ribbon.RibbonPageGroup)
+        Dim moduleDefinition As New VelratoWorkspaceModuleDefinition With {
             .Key = moduleKey,
             .Category = String.Empty,
             .Caption = caption,
@@ -366,8 +366,8 @@ Partial Public Class FrmMain
         ' A repeated moduleKey replaces the dictionary entry, but the list keeps both definitions.
         WorkspaceModules(moduleKey) = moduleDefinition
     End Sub
-    Private Sub AddWorkspaceUtilityModule(modules As List(Of SilaWorkspaceModuleDefinition), moduleKey As String, moduleCaption As String, groupCaption As String, ParamArray sourceItems() As DevExpress.XtraBars.BarItem)
-        Dim moduleDefinition As New SilaWorkspaceModuleDefinition With {
+    Private Sub AddWorkspaceUtilityModule(modules As List(Of VelratoWorkspaceModuleDefinition), moduleKey As String, moduleCaption As String, groupCaption As String, ParamArray sourceItems() As DevExpress.XtraBars.BarItem)
+        Dim moduleDefinition As New VelratoWorkspaceModuleDefinition With {
             .Key = moduleKey,
             .Category = String.Empty,
             .Caption = moduleCaption,
@@ -375,7 +375,7 @@ Partial Public Class FrmMain
         }
         ' The single group key is derived from the module key, e.g. "Tools" becomes
         ' "ToolsCommands".
-        Dim groupDefinition As New SilaWorkspaceCommandGroupDefinition With {
+        Dim groupDefinition As New VelratoWorkspaceCommandGroupDefinition With {
             .Key = moduleKey & "Commands",
             .Caption = groupCaption
         }
@@ -385,7 +385,7 @@ Partial Public Class FrmMain
             If item Is Nothing OrElse Not CanUseWorkspaceRibbonItem(item) Then Continue For
             Dim commandCaption = (If(item.Caption, String.Empty)).Trim()
             If commandCaption.Length = 0 Then Continue For
-            groupDefinition.Commands.Add(New SilaWorkspaceCommandDefinition With {
+            groupDefinition.Commands.Add(New VelratoWorkspaceCommandDefinition With {
                 .Key = item.Name,
                 .Caption = commandCaption,
                 .Description = groupCaption,

@@ -15,7 +15,7 @@ Partial Public Class FrmMain
     Private Sub ApplyNewModuleSecurityLegacy()
         If workspaceHome Is Nothing Then Return
 
-        Dim modules As New List(Of SilaWorkspaceModuleDefinition)
+        Dim modules As New List(Of VelratoWorkspaceModuleDefinition)
 
         ' The module list is cleared first, so each rebuild starts from empty.
         WorkspaceModules.Clear()
@@ -390,7 +390,7 @@ Partial Public Class FrmMain
         ActivateWorkspaceLiteModule(moduleKey)
     End Sub
 
-    Private Sub OpenWorkspaceModuleHub(moduleDefinition As SilaWorkspaceModuleDefinition)
+    Private Sub OpenWorkspaceModuleHub(moduleDefinition As VelratoWorkspaceModuleDefinition)
         ' A module with no usable commands is never opened, and an already open one is
         ' re-activated instead of created again.
         If moduleDefinition Is Nothing OrElse Not moduleDefinition.HasCommands Then Return
@@ -399,7 +399,7 @@ Partial Public Class FrmMain
         OpenOrActivateWorkspaceModule(moduleDefinition.Key, moduleDefinition.Caption, AddressOf moduleDefinition.CreateForm)
     End Sub
 
-    Private Sub WorkspaceModuleHub_CommandRequested(ownerForm As Form, command As SilaWorkspaceCommandDefinition)
+    Private Sub WorkspaceModuleHub_CommandRequested(ownerForm As Form, command As VelratoWorkspaceCommandDefinition)
         If command Is Nothing OrElse command.SourceItem Is Nothing Then Exit Sub
 
         ' Disabled commands are refused, with one exception. BarReportStudio still runs when

@@ -19,7 +19,7 @@ Partial Public Class FrmMain
         If Not AuthenticatedSessionInitialized OrElse IsDisposed OrElse Disposing OrElse Not IsHandleCreated Then Return
         If Not SilaStartupPerformanceSwitches.InvoiceSpare AndAlso Not SilaStartupPerformanceSwitches.InvoiceWorkspaceSpare Then Return
 
-        Dim sessionKey As String = SilaSessionContext.Current.CacheKey
+        Dim sessionKey As String = VelratoSessionContext.Current.CacheKey
         ' Spares built for an earlier session are disposed before the new key is stored. Discard
         ' clears the key, so the order matters.
         If _idleInvoicePreparationSession <> sessionKey Then
@@ -49,7 +49,7 @@ Partial Public Class FrmMain
 
     Private Sub IdleInvoicePreparationTick(sender As Object, e As EventArgs)
         If IsDisposed OrElse Disposing OrElse Not AuthenticatedSessionInitialized OrElse
-           _idleInvoicePreparationSession <> SilaSessionContext.Current.CacheKey Then
+           _idleInvoicePreparationSession <> VelratoSessionContext.Current.CacheKey Then
             DiscardIdleInvoicePreparation()
             Return
         End If
@@ -92,7 +92,7 @@ Partial Public Class FrmMain
         If IsDisposed OrElse Disposing OrElse Not AuthenticatedSessionInitialized OrElse Not Visible Then Return
         ' The session may have changed between the tick and this idle event. Building here would
         ' tie a spare to the wrong session.
-        If _idleInvoicePreparationSession <> SilaSessionContext.Current.CacheKey Then Return
+        If _idleInvoicePreparationSession <> VelratoSessionContext.Current.CacheKey Then Return
 
         Try
             ' Only one heavy form is built per idle pass. After the invoice spare exists, the
@@ -155,7 +155,7 @@ Partial Public Class FrmMain
 
     Private Function TakeSalesWorkspaceSpare() As FrmWorkspaceSales
         If Not SilaStartupPerformanceSwitches.InvoiceWorkspaceSpare OrElse
-           _idleInvoicePreparationSession <> SilaSessionContext.Current.CacheKey Then
+           _idleInvoicePreparationSession <> VelratoSessionContext.Current.CacheKey Then
             Return Nothing
         End If
         Dim workspace = _salesWorkspaceSpare

@@ -102,7 +102,7 @@ Partial Public Class FrmMain
                 If shown.LengthInTextElements > 20 Then
                     branchName = shown.SubstringByTextElements(0, 19) & "…"
                 End If
-                Me.TxtBranchName.Caption = If(branchName.Length = 0, String.Empty, SilaBranchStatusItems.Embed("الفرع: " & branchName))
+                Me.TxtBranchName.Caption = If(branchName.Length = 0, String.Empty, VelratoBranchStatusItems.Embed("الفرع: " & branchName))
                 Dim notice As String = SilaBranchMode.LicenceNoticeLine()
                 ' The licence notice goes on a second line only when non-empty. Trim drops the
                 ' leading line break when there is a notice but no branch name.

@@ -83,7 +83,7 @@ Partial Public Class FrmMain
 
         ApplyArchiveCenterSecurity()
     End Sub
-    Friend Sub OpenCrmWorkspace(service As VelratoCrmService)
+    Friend Sub OpenCrmWorkspace(service As SilaCrmService)
         If UseVelratoWorkspace Then
             OpenOrActivateWorkspaceModule("RibbonPageCRM", "علاقات العملاء", Function() New FrmCrmToday(service))
         Else
@@ -139,7 +139,7 @@ Partial Public Class FrmMain
                     ' Workspace tiles are not rebuilt during login preparation, while a theme is
                     ' being applied, or while the shell is hidden. Only the ribbon images are
                     ' refreshed then.
-                    If Not _preparingAuthenticatedPresentation AndAlso Not VelratoProductThemePolicy.IsApplying AndAlso ShellDisplayState <> VelratoMainShellDisplayState.Hidden Then
+                    If Not _preparingAuthenticatedPresentation AndAlso Not VelratoProductThemePolicy.IsApplying AndAlso ShellDisplayState <> SilaMainShellDisplayState.Hidden Then
                         Dim crmModule As VelratoWorkspaceModuleDefinition = GetWorkspaceCatalogModule("RibbonPageCRM")
                         If crmModule IsNot Nothing Then
                             crmModule.SvgImage = crmButton.ImageOptions.SvgImage
@@ -260,7 +260,7 @@ Partial Public Class FrmMain
         Public Property Caption As String
     End Class
 
-    Public Async Function ApplyAuthenticatedShellForLoginAsync(mode As VelratoMainShellMode) As System.Threading.Tasks.Task
+    Public Async Function ApplyAuthenticatedShellForLoginAsync(mode As SilaMainShellMode) As System.Threading.Tasks.Task
         Await VelratoPrivateFeatures.RefreshAsync()
         ' The form may have been closed, or exit requested, while the feature refresh was awaited.
         If IsDisposed OrElse Disposing OrElse VelratoStartupCoordinator.IsFinalExitRequested Then

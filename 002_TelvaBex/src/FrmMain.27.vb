@@ -12,7 +12,7 @@ Partial Public Class FrmMain
 
     ' ================== ميزات السحابة ==================
     Private Async Function ShowReturnedDocumentsAsync(company As String, source As String) As Task
-        Dim runtimeSession = SilaSessionContext.Current
+        Dim runtimeSession = VelratoSessionContext.Current
         Await _returnedDocumentsGate.WaitAsync()
         Try
             If Not IsCurrentReturnNotice(runtimeSession, company) Then Exit Function
@@ -44,7 +44,7 @@ Partial Public Class FrmMain
                 SilaOfflineDialogs.DialogIcon.Information)
             ' Acknowledge only after the dialog returns in the same session, so unseen notes stay
             ' unacknowledged and reappear.
-            If IsDisposed OrElse Not ReferenceEquals(runtimeSession, SilaSessionContext.Current) Then Exit Function
+            If IsDisposed OrElse Not ReferenceEquals(runtimeSession, VelratoSessionContext.Current) Then Exit Function
             SilaOutageDocuments.Acknowledge(withWarehouse)
             For Each note In withWarehouse.Keys
                 ' The key is the note path with its extension changed to .pending, so a later

@@ -28,7 +28,7 @@ Partial Public Class FrmMain
             If Not PendingInvoiceOpens.Add(invoicePendingKey) Then Exit Sub
         End If
 
-        Dim startupSessionCacheKey As String = SilaSessionContext.Current.CacheKey
+        Dim startupSessionCacheKey As String = VelratoSessionContext.Current.CacheKey
         Dim invoiceStopwatch As System.Diagnostics.Stopwatch = Nothing
         Dim usedInvoiceSpare As Boolean
 
@@ -56,7 +56,7 @@ Partial Public Class FrmMain
                 If IsDisposed OrElse Disposing Then Exit Try
                 ' If the session changed since this call started, the invoice is dropped rather
                 ' than opened against another session.
-                If SilaStartupPerformanceSwitches.InvoiceSpare AndAlso startupSessionCacheKey <> SilaSessionContext.Current.CacheKey Then Exit Try
+                If SilaStartupPerformanceSwitches.InvoiceSpare AndAlso startupSessionCacheKey <> VelratoSessionContext.Current.CacheKey Then Exit Try
                 invoiceForm = New FrmFatora
             End If
             invoiceForm.TrackInvoiceOpening(invoiceStopwatch, usedInvoiceSpare)
@@ -86,12 +86,12 @@ Partial Public Class FrmMain
         If SilaCompanyLinkState.IsLost Then Exit Sub
         If IsNothing(ProgDr) Then Exit Sub
         _systemAlertsLastRefreshStartUtc = DateTime.UtcNow
-        Dim startupSessionCacheKey As String = SilaSessionContext.Current.CacheKey
+        Dim startupSessionCacheKey As String = VelratoSessionContext.Current.CacheKey
         SystemAlertsBadgeRefreshRunning = True
         Try
             Dim alertDt As DataTable = Await Task.Run(Function() TelvaBexAlertCenterService.LoadBadgeCounts(0))
             ' Results that arrive after disposal, a lost link or a session switch are discarded.
-            If IsDisposed OrElse SilaCompanyLinkState.IsLost OrElse startupSessionCacheKey <> SilaSessionContext.Current.CacheKey OrElse alertDt Is Nothing OrElse alertDt.Rows.Count = 0 Then Exit Sub
+            If IsDisposed OrElse SilaCompanyLinkState.IsLost OrElse startupSessionCacheKey <> VelratoSessionContext.Current.CacheKey OrElse alertDt Is Nothing OrElse alertDt.Rows.Count = 0 Then Exit Sub
 
             Dim warningCount As Integer = OBJ.ToDec(alertDt.Rows(0)("WarningCount"), Nothing)
             Dim notificationCount As Integer = OBJ.ToDec(alertDt.Rows(0)("NotificationCount"), Nothing)
@@ -110,7 +110,7 @@ Partial Public Class FrmMain
         Catch
             ' Only the current session's buttons are hidden. A failure from an older session
             ' leaves them alone.
-            If startupSessionCacheKey = SilaSessionContext.Current.CacheKey Then HideSystemAlertsButtons()
+            If startupSessionCacheKey = VelratoSessionContext.Current.CacheKey Then HideSystemAlertsButtons()
         Finally
             SystemAlertsBadgeRefreshRunning = False
         End Try
@@ -127,7 +127,7 @@ Partial Public Class FrmMain
         Try
             Dim connectionString As String
             connectionString = If(OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing, String.Empty, If(OBJ.SQLconn.ConnectionString, String.Empty).Trim())
-            Dim runtime As New SilaReligiousRuntimeService(Application.ProductName,
+            Dim runtime As New VelratoReligiousRuntimeService(Application.ProductName,
                                                            SilaBranchFallback.DeviceSettingsServerName,
                                                            DataBaseName,
                                                            connectionString,
@@ -162,7 +162,7 @@ Partial Public Class FrmMain
             RefreshSystemAlertsBadgeAsync()
         End If
         If Not SilaCloudRuntime.IsOnline AndAlso Not MainActivatedCheckRunning Then
-            Dim activationCacheKey As String = SilaSessionContext.Current.CacheKey
+            Dim activationCacheKey As String = VelratoSessionContext.Current.CacheKey
             Try
                 If OBJ.ToDec(User, Nothing) = 0 Then Exit Sub
                 ' No check runs in the first 60 seconds after the authenticated shell started.
@@ -171,7 +171,7 @@ Partial Public Class FrmMain
                 ' The user number is converted to Long and formatted with the invariant culture,
                 ' so only digits reach the SQL text.
                 Dim userDt As DataTable = Await SilaReadOnlyDataLoader.ExecuteDataTableAsync("SELECT EndSession FROM TblUser WHERE UserNo=" & CLng(OBJ.ToDec(User, Nothing)).ToString(Globalization.CultureInfo.InvariantCulture) & " ", 30, Nothing)
-                If IsDisposed OrElse Disposing OrElse activationCacheKey <> SilaSessionContext.Current.CacheKey OrElse userDt Is Nothing OrElse userDt.Rows.Count = 0 Then Exit Sub
+                If IsDisposed OrElse Disposing OrElse activationCacheKey <> VelratoSessionContext.Current.CacheKey OrElse userDt Is Nothing OrElse userDt.Rows.Count = 0 Then Exit Sub
 
                 If OBJ.ToDec(userDt.Rows(0)("EndSession"), Nothing) = 1 Then
                     XtraMessageBox.Show("انـتـهـت صـلاحيـة الجـلسـة يـرجي تـسـجـيـل الـدخـول مـرة أخري", "الأمـان", MessageBoxButtons.OK, MessageBoxIcon.Warning)

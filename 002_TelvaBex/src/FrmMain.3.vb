@@ -470,7 +470,7 @@ Partial Public Class FrmMain
     Private Shared Function OrderQueueProduceAllowed() As Boolean
         Try
             Dim workOrderType = VelratoOrderDocumentFactory.TargetBookType(17,
-                                                                        VelratoDocumentLinkKind.Produce)
+                                                                        SilaDocumentLinkKind.Produce)
             ' A type of 0 or less means no produce target book exists, so the code falls back to
             ' the general production permission.
             If workOrderType > 0 AndAlso

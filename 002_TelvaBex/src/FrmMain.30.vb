@@ -15,13 +15,13 @@ Partial Public Class FrmMain
     ''' items, then the module's other routed commands. An unusable module or authorization gives an
     ''' empty list, never Nothing.
     ''' </summary>
-    Private Async Function BuildWorkspaceShortcutCandidatesAsync(moduleDefinition As SilaWorkspaceModuleDefinition,
-                                                                 documentTypes As IEnumerable(Of Integer)) As Task(Of IEnumerable(Of SilaWorkspaceShortcutCandidate))
-        Dim candidates As New List(Of SilaWorkspaceShortcutCandidate)
+    Private Async Function BuildWorkspaceShortcutCandidatesAsync(moduleDefinition As VelratoWorkspaceModuleDefinition,
+                                                                 documentTypes As IEnumerable(Of Integer)) As Task(Of IEnumerable(Of VelratoWorkspaceShortcutCandidate))
+        Dim candidates As New List(Of VelratoWorkspaceShortcutCandidate)
         If moduleDefinition Is Nothing Then Return candidates
 
         ' Taken before any Await so the session can be compared after each load.
-        Dim sessionCacheKey = SilaSessionContext.Current.CacheKey
+        Dim sessionCacheKey = VelratoSessionContext.Current.CacheKey
         ' Uses the module's stored authorization and refreshes it only when there is none.
         Dim authorization = If(moduleDefinition.Authorization, RefreshWorkspaceAuthorization(moduleDefinition))
         If authorization Is Nothing OrElse Not authorization.ModuleAllowed Then Return candidates
@@ -48,7 +48,7 @@ Partial Public Class FrmMain
                 Nothing)
             ' If the session changed during the load, the empty list is returned instead of
             ' building shortcuts for the old session. The same check follows the sheet load.
-            If sessionCacheKey <> SilaSessionContext.Current.CacheKey Then
+            If sessionCacheKey <> VelratoSessionContext.Current.CacheKey Then
                 Return candidates
             End If
 
@@ -66,7 +66,7 @@ Partial Public Class FrmMain
             Dim sheets = Await SilaWorkspaceReferenceCache.LoadAllowedSheetsAsync(
                 documentTypeIds,
                 Nothing)
-            If sessionCacheKey <> SilaSessionContext.Current.CacheKey Then
+            If sessionCacheKey <> VelratoSessionContext.Current.CacheKey Then
                 Return candidates
             End If
 
@@ -111,7 +111,7 @@ Partial Public Class FrmMain
 
                 ' DisplayOrder sorts by document type, then sheet, as long as sheet ids stay below
                 ' 100000. For example, type 3 with sheet 12 gives 300012.
-                candidates.Add(New SilaWorkspaceShortcutCandidate() With {
+                candidates.Add(New VelratoWorkspaceShortcutCandidate() With {
                     .Route = route,
                     .Caption = Convert.ToString(row("SheetName")).Trim(),
                     .Description = If(documentTypeLabel.Length > 0,
@@ -197,7 +197,7 @@ Partial Public Class FrmMain
 
                 ' Images and the enabled state come from the catalog command when one exists,
                 ' otherwise from the ribbon item.
-                candidates.Add(New SilaWorkspaceShortcutCandidate() With {
+                candidates.Add(New VelratoWorkspaceShortcutCandidate() With {
                     .Route = route,
                     .Caption = caption,
                     .Description = If(String.IsNullOrWhiteSpace(documentTypeLabel),
@@ -254,7 +254,7 @@ Partial Public Class FrmMain
                     ' A ribbon command in a report-captioned group becomes a Report route, so its
                     ' key and category match the report pass.
                     If isReportShortcut Then route.TargetKind = SilaWorkspaceShortcutTargetKind.Report
-                    candidates.Add(New SilaWorkspaceShortcutCandidate() With {
+                    candidates.Add(New VelratoWorkspaceShortcutCandidate() With {
                         .Route = route,
                         .Caption = command.Caption,
                         .Description = If(String.IsNullOrWhiteSpace(group.Caption),

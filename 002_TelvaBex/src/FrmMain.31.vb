@@ -49,7 +49,7 @@ Partial Public Class FrmMain
     End Function
 
     Private Async Sub BarWorkspaceShortcut_ItemClick(sender As Object, e As ItemClickEventArgs) Handles BarWorkspaceShortcut.ItemClick
-        Dim currentShortcut As VelratoWorkspaceShortcutDefinition = ResolveCurrentWorkspaceShortcut()
+        Dim currentShortcut As SilaWorkspaceShortcutDefinition = ResolveCurrentWorkspaceShortcut()
         If currentShortcut Is Nothing Then
             BarWorkspaceShortcut.Checked = False
             Return
@@ -72,7 +72,7 @@ Partial Public Class FrmMain
         End If
     End Sub
 
-    Private Async Sub workspaceHome_ShortcutRemoveRequested(shortcut As VelratoWorkspaceShortcutDefinition) Handles workspaceHome.ShortcutRemoveRequested
+    Private Async Sub workspaceHome_ShortcutRemoveRequested(shortcut As SilaWorkspaceShortcutDefinition) Handles workspaceHome.ShortcutRemoveRequested
         ' Group shortcuts are ignored here; only single shortcuts are removed through this event.
         If shortcut Is Nothing OrElse shortcut.IsGroupShortcut Then Return
 

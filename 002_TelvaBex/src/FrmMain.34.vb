@@ -15,7 +15,7 @@ Partial Public Class FrmMain
     ''' The codes in the shortcut-menu array repeat the codes passed to AddAllowedWorkspaceCommand,
     ''' so keep both in step when commands change.
     ''' </summary>
-    Private Sub OpenFatoraModule(definition As SilaWorkspaceModuleDefinition)
+    Private Sub OpenFatoraModule(definition As VelratoWorkspaceModuleDefinition)
         OpenPrimaryWorkspaceForm(definition.ResourceKey,
             Function()
                 Dim commands As New List(Of SilaWorkspaceRibbonCommand)()
@@ -25,7 +25,7 @@ Partial Public Class FrmMain
                 AddAllowedWorkspaceCommand(commands, 18, BarFatoraGarmetraShraNo, True)
 
                 Dim [module] As New FrmWorkspaceSales()
-                [module].InvoiceProfile = SilaWorkspaceInvoiceProfile.CreatePurchases()
+                [module].InvoiceProfile = VelratoWorkspaceInvoiceProfile.CreatePurchases()
                 [module].ModuleDefinition = definition
                 [module].WorkspaceRibbonCommands = commands
                 [module].CanViewAmounts = SilaSalesWorkspaceDataService.CanCurrentUserViewAmounts()
@@ -44,7 +44,7 @@ Partial Public Class FrmMain
     ''' <summary>
     ''' The stock documents workspace reuses the sales form with the stock-document profile.
     ''' </summary>
-    Private Sub OpenFatoraModuleWithoutRibbonFatora(definition As SilaWorkspaceModuleDefinition)
+    Private Sub OpenFatoraModuleWithoutRibbonFatora(definition As VelratoWorkspaceModuleDefinition)
         OpenPrimaryWorkspaceForm(definition.ResourceKey,
             Function()
                 Dim commands As New List(Of SilaWorkspaceRibbonCommand)()
@@ -53,7 +53,7 @@ Partial Public Class FrmMain
                 AddAllowedWorkspaceCommand(commands, 6, BarFatoraFirst, False)
 
                 Dim [module] As New FrmWorkspaceSales()
-                [module].InvoiceProfile = SilaWorkspaceInvoiceProfile.CreateStockDocuments()
+                [module].InvoiceProfile = VelratoWorkspaceInvoiceProfile.CreateStockDocuments()
                 [module].ModuleDefinition = definition
                 [module].WorkspaceRibbonCommands = commands
                 [module].CanViewAmounts = SilaSalesWorkspaceDataService.CanCurrentUserViewAmounts()
@@ -70,7 +70,7 @@ Partial Public Class FrmMain
             End Function)
     End Sub
 
-    Private Sub OpenInventoryModule(definition As SilaWorkspaceModuleDefinition)
+    Private Sub OpenInventoryModule(definition As VelratoWorkspaceModuleDefinition)
         OpenPrimaryWorkspaceForm(definition.ResourceKey,
             Function()
                 Dim commands As New List(Of SilaWorkspaceRibbonCommand)()
@@ -94,7 +94,7 @@ Partial Public Class FrmMain
             End Function)
     End Sub
 
-    Private Sub OpenManufacturingModule(definition As SilaWorkspaceModuleDefinition)
+    Private Sub OpenManufacturingModule(definition As VelratoWorkspaceModuleDefinition)
         OpenPrimaryWorkspaceForm(definition.ResourceKey,
             Function()
                 Dim commands As New List(Of SilaWorkspaceRibbonCommand)()
@@ -114,7 +114,7 @@ Partial Public Class FrmMain
             End Function)
     End Sub
 
-    Private Sub OpenAccountingModule(definition As SilaWorkspaceModuleDefinition)
+    Private Sub OpenAccountingModule(definition As VelratoWorkspaceModuleDefinition)
         OpenPrimaryWorkspaceForm(definition.ResourceKey,
             Function()
                 Dim [module] As New FrmWorkspaceAccounting()
@@ -138,8 +138,8 @@ Partial Public Class FrmMain
             End Function)
     End Sub
 
-    Private Sub OpenReceiptsModule(definition As SilaWorkspaceModuleDefinition,
-                                   receiptProfile As SilaWorkspaceReceiptProfile)
+    Private Sub OpenReceiptsModule(definition As VelratoWorkspaceModuleDefinition,
+                                   receiptProfile As VelratoWorkspaceReceiptProfile)
         OpenPrimaryWorkspaceForm(definition.ResourceKey,
             Function()
                 Dim commands As New List(Of SilaWorkspaceRibbonCommand)()
@@ -200,7 +200,7 @@ Partial Public Class FrmMain
 
 #Region "فورين"
 
-    Private Sub OpenForeignCurrencyModule(definition As SilaWorkspaceModuleDefinition)
+    Private Sub OpenForeignCurrencyModule(definition As VelratoWorkspaceModuleDefinition)
         OpenPrimaryWorkspaceForm(definition.ResourceKey,
             Function()
                 Dim [module] As New FrmWorkspaceForeignCurrency()
@@ -221,7 +221,7 @@ Partial Public Class FrmMain
 
 #Region "الاصول والمشاريع"
 
-    Private Sub OpenFixedAssetsModule(definition As SilaWorkspaceModuleDefinition)
+    Private Sub OpenFixedAssetsModule(definition As VelratoWorkspaceModuleDefinition)
         OpenPrimaryWorkspaceForm(definition.ResourceKey,
             Function()
                 Dim [module] As New FrmWorkspaceFixedAssets()
@@ -232,7 +232,7 @@ Partial Public Class FrmMain
             End Function)
     End Sub
 
-    Private Sub OpenProjectsModule(definition As SilaWorkspaceModuleDefinition)
+    Private Sub OpenProjectsModule(definition As VelratoWorkspaceModuleDefinition)
         OpenPrimaryWorkspaceForm(definition.ResourceKey,
             Function()
                 Dim [module] As New FrmWorkspaceProjects()
@@ -248,7 +248,7 @@ Partial Public Class FrmMain
 
 #Region "الفروع"
 
-    Private Sub OpenBranchesModule(definition As SilaWorkspaceModuleDefinition)
+    Private Sub OpenBranchesModule(definition As VelratoWorkspaceModuleDefinition)
         OpenPrimaryWorkspaceForm(definition.ResourceKey,
             Function()
                 Dim [module] As New FrmWorkspaceBranches()

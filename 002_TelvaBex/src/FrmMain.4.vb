@@ -24,7 +24,7 @@ Partial Class FrmMain
     Private Shared Function OrderQueueBillAllowed(ByVal orderBookType As Integer) As Boolean
         Dim billBookType = VelratoOrderDocumentFactory.TargetBookType(
             orderBookType,
-            VelratoDocumentLinkKind.Bill)
+            SilaDocumentLinkKind.Bill)
         If billBookType <= 0 OrElse Not VelratoPermissionEvaluator.CanExecuteDocument(billBookType, "Create", True) Then
             Return False
         End If
@@ -461,7 +461,7 @@ Partial Class FrmMain
         UpdateReligiousPanelVisibility()
     End Sub
     Private Sub ReligiousRuntimeNotificationDue(ByVal sender As Object,
-                                                ByVal scheduledEvent As VelratoReligiousScheduledEvent)
+                                                ByVal scheduledEvent As SilaReligiousScheduledEvent)
         If scheduledEvent Is Nothing OrElse IsDisposed OrElse Disposing OrElse
            sender IsNot _religiousRuntime Then Return
 
@@ -516,7 +516,7 @@ Partial Class FrmMain
         ' loading, and with an initialized runtime whose panel is enabled.
         Dim desired = runtime IsNot Nothing AndAlso runtime.IsInitialized AndAlso
                       runtime.EffectiveSettings.PanelEnabled AndAlso
-                      _shellDisplayState <> VelratoMainShellDisplayState.Loading AndAlso
+                      _shellDisplayState <> SilaMainShellDisplayState.Loading AndAlso
                       Not UseVelratoWorkspace AndAlso ActiveMdiChild Is Nothing
         pnlClassicReligiousHost.Visible = desired
         If desired Then
@@ -531,7 +531,7 @@ Partial Class FrmMain
         ' mutually exclusive.
         Dim desired = runtime IsNot Nothing AndAlso runtime.IsInitialized AndAlso
                       runtime.EffectiveSettings.PanelEnabled AndAlso
-                      _shellDisplayState <> VelratoMainShellDisplayState.Loading AndAlso
+                      _shellDisplayState <> SilaMainShellDisplayState.Loading AndAlso
                       UseVelratoWorkspace
         workspaceHome.SetReligiousPanelVisible(desired)
     End Sub
@@ -561,7 +561,7 @@ Partial Class FrmMain
 
     Friend Sub StartReminderRuntime()
         ' Not started while the shell is still loading.
-        If IsDisposed OrElse Disposing OrElse _shellDisplayState = VelratoMainShellDisplayState.Loading Then Return
+        If IsDisposed OrElse Disposing OrElse _shellDisplayState = SilaMainShellDisplayState.Loading Then Return
 
         ' Stopping first lets a second start reset the session key and background flag.
         StopReminderRuntime()

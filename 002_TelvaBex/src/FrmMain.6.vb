@@ -21,8 +21,8 @@ Partial Public Class FrmMain
     ''' and marble moves. Coverage must run after every explicit module exists so that it only fills
     ''' gaps.
     ''' </summary>
-    Private Function BuildWorkspaceRibbonCatalog() As List(Of SilaWorkspaceModuleDefinition)
-        Dim modules As New List(Of SilaWorkspaceModuleDefinition)()
+    Private Function BuildWorkspaceRibbonCatalog() As List(Of VelratoWorkspaceModuleDefinition)
+        Dim modules As New List(Of VelratoWorkspaceModuleDefinition)()
         Dim sourcePages As List(Of RibbonPage) = DiscoverWorkspaceCatalogPages()
         ' All three sets ignore case, so names that differ only by letter case count as the same
         ' entry.
@@ -94,7 +94,7 @@ Partial Public Class FrmMain
         AddWorkspaceCatalogModule(modules, "Settings", "الإعدادات", "الموارد والإدارة", BarSetting, RibbonPageSetting, settingsGroups, globalGroupNames, Nothing, Nothing, RibbonPageSetting)
         ' LastOrDefault picks the most recently added Settings module if the key occurs more than
         ' once.
-        Dim settingsModule As SilaWorkspaceModuleDefinition = modules.LastOrDefault(Function(moduleDefinition) moduleDefinition IsNot Nothing AndAlso String.Equals(moduleDefinition.Key, "Settings", StringComparison.OrdinalIgnoreCase))
+        Dim settingsModule As VelratoWorkspaceModuleDefinition = modules.LastOrDefault(Function(moduleDefinition) moduleDefinition IsNot Nothing AndAlso String.Equals(moduleDefinition.Key, "Settings", StringComparison.OrdinalIgnoreCase))
         If settingsModule IsNot Nothing Then
             ' Group order is renumbered 0..n-1 in list order, so the concatenation order is kept.
             ' For example, 3 settings groups and 2 security groups get 0, 1, 2, 3, 4.
@@ -148,15 +148,15 @@ Partial Public Class FrmMain
         ' Activity is checked before authorization is applied, so modules that are removed here
         ' never get routes.
         Dim availableModules = modules.
-            Where(Function(definition As SilaWorkspaceModuleDefinition) definition IsNot Nothing AndAlso definition.HasCommands AndAlso WorkspaceCatalogModuleActivityAllowed(definition.Key)).
+            Where(Function(definition As VelratoWorkspaceModuleDefinition) definition IsNot Nothing AndAlso definition.HasCommands AndAlso WorkspaceCatalogModuleActivityAllowed(definition.Key)).
             ToList()
-        For Each definition As SilaWorkspaceModuleDefinition In availableModules
+        For Each definition As VelratoWorkspaceModuleDefinition In availableModules
             ApplyWorkspaceAuthorizationAndRoutes(definition)
         Next
         ' A module whose Authorization is still Nothing after the call is dropped, as are modules
         ' that are not allowed. Only these final modules are passed to the audit.
         availableModules = availableModules.
-            Where(Function(definition As SilaWorkspaceModuleDefinition) definition.Authorization IsNot Nothing AndAlso definition.Authorization.ModuleAllowed).
+            Where(Function(definition As VelratoWorkspaceModuleDefinition) definition.Authorization IsNot Nothing AndAlso definition.Authorization.ModuleAllowed).
             ToList()
         UpdateWorkspaceCatalogAudit(sourcePages, availableModules)
         Return availableModules
@@ -166,7 +166,7 @@ Partial Public Class FrmMain
     ''' Makes sure every expected ribbon command appears in some module. It either creates a module
     ''' for the command's source group or adds the command to a group.
     ''' </summary>
-    Private Sub EnsureWorkspaceCatalogCoverage(sourcePages As IEnumerable(Of RibbonPage), modules As List(Of SilaWorkspaceModuleDefinition))
+    Private Sub EnsureWorkspaceCatalogCoverage(sourcePages As IEnumerable(Of RibbonPage), modules As List(Of VelratoWorkspaceModuleDefinition))
         If sourcePages Is Nothing OrElse modules Is Nothing Then
             Return
         End If
@@ -174,9 +174,9 @@ Partial Public Class FrmMain
         ' Keys combine page, source group and command, so the same command in two different groups
         ' counts twice.
         Dim representedCommands = New System.Collections.Generic.HashSet(Of String)(System.StringComparer.OrdinalIgnoreCase)
-        For Each definitionEntry In modules.Where(Function(definition As SilaWorkspaceModuleDefinition) definition IsNot Nothing)
-            For Each commandGroup In definitionEntry.Groups.Where(Function(group As SilaWorkspaceCommandGroupDefinition) group IsNot Nothing AndAlso group.Commands IsNot Nothing)
-                For Each item In commandGroup.Commands.Where(Function(command As SilaWorkspaceCommandDefinition) command IsNot Nothing)
+        For Each definitionEntry In modules.Where(Function(definition As VelratoWorkspaceModuleDefinition) definition IsNot Nothing)
+            For Each commandGroup In definitionEntry.Groups.Where(Function(group As VelratoWorkspaceCommandGroupDefinition) group IsNot Nothing AndAlso group.Commands IsNot Nothing)
+                For Each item In commandGroup.Commands.Where(Function(command As VelratoWorkspaceCommandDefinition) command IsNot Nothing)
                     representedCommands.Add(WorkspaceCatalogProjectionKey(WorkspaceCatalogCommandGroupPageName(definitionEntry, commandGroup), commandGroup.SourceGroupName, item))
                 Next
             Next
@@ -199,7 +199,7 @@ Partial Public Class FrmMain
                 AddWorkspaceCatalogModule(modules, sourceGroup.Name, WorkspaceCatalogGroupCaption(sourceGroup, sourcePage.Text), String.Empty, expectedCommand.SourceItem, sourcePage, New RibbonPageGroup() {sourceGroup}, Nothing, Nothing, Nothing, sourcePage)
                 ' LastOrDefault picks up the module just appended. If none matches, the command is
                 ' skipped.
-                coverageOwner = modules.LastOrDefault(Function(definition As SilaWorkspaceModuleDefinition) WorkspaceCatalogCoverageOwnerMatches(definition, sourcePage, sourceGroup))
+                coverageOwner = modules.LastOrDefault(Function(definition As VelratoWorkspaceModuleDefinition) WorkspaceCatalogCoverageOwnerMatches(definition, sourcePage, sourceGroup))
             End If
             If coverageOwner Is Nothing Then
                 Continue For
@@ -207,15 +207,15 @@ Partial Public Class FrmMain
 
             ' The owner may already hold the command, for example a module just built from this
             ' item. This check prevents a duplicate.
-            If coverageOwner.Groups.Where(Function(commandGroup As SilaWorkspaceCommandGroupDefinition) commandGroup IsNot Nothing AndAlso commandGroup.Commands IsNot Nothing).Any(Function(commandGroup As SilaWorkspaceCommandGroupDefinition) commandGroup.Commands.Any(Function(item As SilaWorkspaceCommandDefinition) item IsNot Nothing AndAlso WorkspaceCatalogProjectionKeyMatches(expectedProjectionKey, commandGroup, item))) Then
+            If coverageOwner.Groups.Where(Function(commandGroup As VelratoWorkspaceCommandGroupDefinition) commandGroup IsNot Nothing AndAlso commandGroup.Commands IsNot Nothing).Any(Function(commandGroup As VelratoWorkspaceCommandGroupDefinition) commandGroup.Commands.Any(Function(item As VelratoWorkspaceCommandDefinition) item IsNot Nothing AndAlso WorkspaceCatalogProjectionKeyMatches(expectedProjectionKey, commandGroup, item))) Then
                 Continue For
             End If
 
             ' If no workspace group matches the source group, a new one keyed by the ribbon group
             ' name is added, using the ribbon group's order.
-            Dim workspaceGroup As SilaWorkspaceCommandGroupDefinition = coverageOwner.Groups.FirstOrDefault(Function(commandGroup As SilaWorkspaceCommandGroupDefinition) WorkspaceCatalogCoverageGroupMatches(commandGroup, sourceGroup))
+            Dim workspaceGroup As VelratoWorkspaceCommandGroupDefinition = coverageOwner.Groups.FirstOrDefault(Function(commandGroup As VelratoWorkspaceCommandGroupDefinition) WorkspaceCatalogCoverageGroupMatches(commandGroup, sourceGroup))
             If workspaceGroup Is Nothing Then
-                workspaceGroup = New SilaWorkspaceCommandGroupDefinition() With {
+                workspaceGroup = New VelratoWorkspaceCommandGroupDefinition() With {
                     .Key = sourceGroup.Name,
                     .Caption = WorkspaceCatalogGroupCaption(sourceGroup, String.Empty),
                     .SourceGroupName = sourceGroup.Name,
@@ -230,8 +230,8 @@ Partial Public Class FrmMain
             ' Both lists are re-sorted after each insertion. Commands sort by ItemOrder and groups
             ' by DisplayOrder, with ties broken by caption using the current culture and ignoring
             ' case.
-            workspaceGroup.Commands = workspaceGroup.Commands.OrderBy(Function(command As SilaWorkspaceCommandDefinition) command.ItemOrder).ThenBy(Function(command As SilaWorkspaceCommandDefinition) command.Caption, StringComparer.CurrentCultureIgnoreCase).ToList()
-            coverageOwner.Groups = coverageOwner.Groups.OrderBy(Function(commandGroup As SilaWorkspaceCommandGroupDefinition) commandGroup.DisplayOrder).ThenBy(Function(commandGroup As SilaWorkspaceCommandGroupDefinition) commandGroup.Caption, StringComparer.CurrentCultureIgnoreCase).ToList()
+            workspaceGroup.Commands = workspaceGroup.Commands.OrderBy(Function(command As VelratoWorkspaceCommandDefinition) command.ItemOrder).ThenBy(Function(command As VelratoWorkspaceCommandDefinition) command.Caption, StringComparer.CurrentCultureIgnoreCase).ToList()
+            coverageOwner.Groups = coverageOwner.Groups.OrderBy(Function(commandGroup As VelratoWorkspaceCommandGroupDefinition) commandGroup.DisplayOrder).ThenBy(Function(commandGroup As VelratoWorkspaceCommandGroupDefinition) commandGroup.Caption, StringComparer.CurrentCultureIgnoreCase).ToList()
         Next
     End Sub
 
@@ -239,12 +239,12 @@ Partial Public Class FrmMain
     ''' A module matching both page and group is preferred. Otherwise any module owning the page is
     ''' used, and Nothing means the caller creates one.
     ''' </summary>
-    Private Shared Function FindWorkspaceCatalogCoverageOwner(modules As IEnumerable(Of SilaWorkspaceModuleDefinition), sourcePage As RibbonPage, sourceGroup As RibbonPageGroup) As SilaWorkspaceModuleDefinition
+    Private Shared Function FindWorkspaceCatalogCoverageOwner(modules As IEnumerable(Of VelratoWorkspaceModuleDefinition), sourcePage As RibbonPage, sourceGroup As RibbonPageGroup) As VelratoWorkspaceModuleDefinition
         If modules Is Nothing Then
             Return Nothing
         End If
 
-        Dim exactOwner = modules.FirstOrDefault(Function(definition As SilaWorkspaceModuleDefinition) WorkspaceCatalogCoverageOwnerMatches(definition, sourcePage, sourceGroup))
-        Return If(exactOwner, modules.FirstOrDefault(Function(definition As SilaWorkspaceModuleDefinition) WorkspaceCatalogModuleOwnsPage(definition, sourcePage)))
+        Dim exactOwner = modules.FirstOrDefault(Function(definition As VelratoWorkspaceModuleDefinition) WorkspaceCatalogCoverageOwnerMatches(definition, sourcePage, sourceGroup))
+        Return If(exactOwner, modules.FirstOrDefault(Function(definition As VelratoWorkspaceModuleDefinition) WorkspaceCatalogModuleOwnsPage(definition, sourcePage)))
     End Function
 End Class

@@ -8,12 +8,12 @@ Partial Public Class FrmMain
         End If
 
         ' The module route is set before the command routes and does not depend on them.
-        moduleDefinition.Route = New VelratoWorkspaceRouteDescriptor With {
+        moduleDefinition.Route = New SilaWorkspaceRouteDescriptor With {
             .TargetKind = VelratoWorkspaceShortcutTargetKind.ModuleApplication,
             .ModuleKey = moduleDefinition.Key
         }
 
-        Dim permissionProfile = VelratoWorkspaceDashboardPermissionProfile.FromModule(moduleDefinition)
+        Dim permissionProfile = SilaWorkspaceDashboardPermissionProfile.FromModule(moduleDefinition)
         Dim applicationCommandNames = New HashSet(Of String)(permissionProfile.PermissionCommandNames,
                                                               StringComparer.OrdinalIgnoreCase)
 
@@ -30,7 +30,7 @@ Partial Public Class FrmMain
             Dim commandName = If(command.SourceItem Is Nothing, command.Key, command.SourceItem.Name)
             ' Names in the permission profile, or the BarEsalHaraka name, route to the module
             ' application, case-insensitively. All other commands route to a document flow.
-            command.Route = New VelratoWorkspaceRouteDescriptor With {
+            command.Route = New SilaWorkspaceRouteDescriptor With {
                 .TargetKind = If(applicationCommandNames.Contains(commandName),
                                  VelratoWorkspaceShortcutTargetKind.ModuleApplication,
                                  VelratoWorkspaceShortcutTargetKind.DocumentFlow),
@@ -48,7 +48,7 @@ Partial Public Class FrmMain
             VelratoWorkspaceAuthorizationService.CreateSnapshot(moduleDefinition, AddressOf CanUseWorkspacePermissionCommand)
     End Sub
 
-    Friend Function RefreshWorkspaceAuthorization(moduleDefinition As VelratoWorkspaceModuleDefinition) As VelratoWorkspaceAuthorizationSnapshot
+    Friend Function RefreshWorkspaceAuthorization(moduleDefinition As VelratoWorkspaceModuleDefinition) As SilaWorkspaceAuthorizationSnapshot
         If moduleDefinition Is Nothing Then
             Return Nothing
         End If
@@ -57,7 +57,7 @@ Partial Public Class FrmMain
         Dim authorizationVersion = VelratoSessionContext.Current.CacheKey & "|" &
             CStr(VelratoPermissionEvaluator.InvalidationStamp) & "|" &
             VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity()
-        Dim cached As New KeyValuePair(Of String, VelratoWorkspaceAuthorizationSnapshot)
+        Dim cached As New KeyValuePair(Of String, SilaWorkspaceAuthorizationSnapshot)
         ' A hit also needs the memo's snapshot to still be the object on the module. After
         ' ApplyWorkspaceAuthorizationAndRoutes replaces Authorization, the next call rebuilds even
         ' when the version is unchanged.
@@ -80,7 +80,7 @@ Partial Public Class FrmMain
         ' The memo is written only after a snapshot was built, so a throwing CreateSnapshot leaves
         ' the old entry in place.
         _workspaceAuthorizationMemo(moduleDefinition) =
-            New KeyValuePair(Of String, VelratoWorkspaceAuthorizationSnapshot)(
+            New KeyValuePair(Of String, SilaWorkspaceAuthorizationSnapshot)(
                 authorizationVersion, moduleDefinition.Authorization)
         Return moduleDefinition.Authorization
     End Function
@@ -214,7 +214,7 @@ Partial Public Class FrmMain
         ' An unavailable page adds no module. The caption falls back to the page name.
         If page Is Nothing OrElse Not WorkspaceCatalogPageAvailable(page) Then Return
         AddWorkspaceCatalogModule(modules, moduleKey, WorkspaceCatalogPageCaption(page, page.Name), category,
-                                  Nothing, page, VelratoWorkspaceDynamicRibbonManager.GetGroups(page),
+                                  Nothing, page, SilaWorkspaceDynamicRibbonManager.GetGroups(page),
                                   consumedGroups, excludedItems, extraItems, Nothing)
     End Sub
 

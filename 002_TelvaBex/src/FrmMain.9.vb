@@ -16,7 +16,7 @@ Imports ZaldaTor.Core
 Partial Public Class FrmMain
     Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
-    Private Sub MergeWorkspaceToolsIntoSettings(modules As List(Of SilaWorkspaceModuleDefinition))
+    Private Sub MergeWorkspaceToolsIntoSettings(modules As List(Of VelratoWorkspaceModuleDefinition))
         If modules Is Nothing Then Exit Sub
 
         Dim settingsModule = modules.
@@ -44,7 +44,7 @@ Partial Public Class FrmMain
             ' Tools groups are pushed to at least 100000 so they sort after Settings' own
             ' page-derived groups. For example, order 3002 becomes 100000, and order 120000 stays
             ' 120000.
-            Dim merged = New SilaWorkspaceCommandGroupDefinition With {
+            Dim merged = New VelratoWorkspaceCommandGroupDefinition With {
                 .Key = group.Key,
                 .Caption = group.Caption,
                 .SourceGroupName = group.SourceGroupName,
@@ -228,7 +228,7 @@ Partial Public Class FrmMain
                 Dim item = link.Item
                 If item Is Nothing Then Continue For
 
-                Dim documentCommand = TryCast(item.Tag, SilaWorkspaceDocumentCommandInfo)
+                Dim documentCommand = TryCast(item.Tag, VelratoWorkspaceDocumentCommandInfo)
                 Select Case SilaWorkspaceDocumentCommandResolver.ResolveDocumentType(item.Name, documentCommand, 0)
                     Case BillKind.Sales, BillKind.Rof3
                         Return group
@@ -345,7 +345,7 @@ Partial Public Class FrmMain
         ' Tools is folded into Settings, so "Tools" is looked up as "Settings".
         moduleKey = NormalizeWorkspaceLiteModuleKey(moduleKey)
 
-        Dim [module] As SilaWorkspaceModuleDefinition = Nothing
+        Dim [module] As VelratoWorkspaceModuleDefinition = Nothing
         ' A missing, empty or unauthorised module leaves the active module key and ribbon
         ' unchanged.
         If Not WorkspaceModules.TryGetValue(moduleKey, [module]) OrElse [module] Is Nothing OrElse Not [module].HasCommands OrElse

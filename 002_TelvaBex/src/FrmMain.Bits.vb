@@ -134,7 +134,7 @@ Partial Public Class FrmMain
         ResidentStatus.Visibility = If(eligible, BarItemVisibility.Always, BarItemVisibility.Never)
         ' The fingerprint has the form "True|False|<cache key>|<stamp>". Any change in
         ' eligibility, mode, session or permissions forces a reapply.
-        Dim snapshot = eligible.ToString() & "|" & SilaMainShellModeResolver.IsWorkspaceEnabled().ToString() & "|" & SilaSessionContext.Current.CacheKey & "|" &
+        Dim snapshot = eligible.ToString() & "|" & SilaMainShellModeResolver.IsWorkspaceEnabled().ToString() & "|" & VelratoSessionContext.Current.CacheKey & "|" &
                        SilaPermissionEvaluator.InvalidationStamp.ToString()
         ' The refresh is skipped only when CatalogOnce is on, nothing changed and no refresh is
         ' pending.
@@ -545,7 +545,7 @@ Partial Public Class FrmMain
         If SilaMainShellModeResolver.Resolve() <> SilaMainShellMode.Workspace Then Exit Sub
         ' An existing presentation is reused unless it has been disposed.
         If _workspaceStartupPresentation Is Nothing OrElse _workspaceStartupPresentation.IsDisposed Then
-            _workspaceStartupPresentation = New SilaWorkspaceStartupPresentation(Me)
+            _workspaceStartupPresentation = New VelratoWorkspaceStartupPresentation(Me)
         End If
     End Sub
 
@@ -616,7 +616,7 @@ Partial Public Class FrmMain
 
     Private Shared Function ReportStudioCommandDenialLive() As String
         Try
-            Dim context = SilaReportStudioContext.CaptureNative()
+            Dim context = VelratoReportStudioContext.CaptureNative()
             ' An empty string means allowed. Every failure, including Demand throwing, becomes the
             ' reason text.
             If Not context.CaptureValid Then Return If(String.IsNullOrWhiteSpace(context.DeniedReason), "تعذر تجهيز سياق التقرير.", context.DeniedReason)
@@ -632,7 +632,7 @@ Partial Public Class FrmMain
         Try
             ' Access is demanded again on click, because availability was computed once at Shown.
             ' A studio that is already open is activated instead of duplicated.
-            SilaReportStudioService.Demand(SilaReportStudioContext.CaptureNative())
+            SilaReportStudioService.Demand(VelratoReportStudioContext.CaptureNative())
             For Each openForm As Form In My.Application.OpenForms
                 If TypeOf openForm Is FrmSilaStudio Then
                     ActivateWorkspaceFloatingForm(openForm)

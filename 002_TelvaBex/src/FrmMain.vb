@@ -30,8 +30,8 @@ Partial Public Class FrmMain
     ''' emptied but never replaced.
     ''' </summary>
     Private ReadOnly _connectionHealthSamples As System.Collections.Generic.Queue(Of Long)
-    Private _branchItems As SilaBranchStatusItems
-    Private _branchCoordinator As SilaOfflineLossCoordinator
+    Private _branchItems As VelratoBranchStatusItems
+    Private _branchCoordinator As VelratoOfflineLossCoordinator
     Private _branchSwitchBusy As Boolean
     Private _branchOnlineProbeBusy As Boolean
     Private _branchReturnReady As Boolean
@@ -87,7 +87,7 @@ Partial Public Class FrmMain
     Private _trayExitWait As System.Threading.RegisteredWaitHandle
     Private _trayPeerExitRequested As Boolean
     Private _trayTakeoverTimer As System.Windows.Forms.Timer
-    Private _workspaceStartupPresentation As SilaWorkspaceStartupPresentation
+    Private _workspaceStartupPresentation As VelratoWorkspaceStartupPresentation
     ''' <summary>
     ''' ThreadStatic gives each thread its own copy of this flag and of the memo value below. A
     ''' value set on the UI thread is never seen by worker threads, which start with False and
@@ -121,7 +121,7 @@ Partial Public Class FrmMain
     ''' missing Release blocks later callers. An extra Release lets two callers in at once.
     ''' </summary>
     Private ReadOnly _returnedDocumentsGate As System.Threading.SemaphoreSlim
-    Private _religiousRuntime As SilaReligiousRuntimeService
+    Private _religiousRuntime As VelratoReligiousRuntimeService
     Private _religiousRuntimeVersion As Integer
     Private _religiousToast As FrmSilaReligiousToast
     Private _reminderTimer As System.Windows.Forms.Timer
@@ -140,11 +140,11 @@ Partial Public Class FrmMain
     ''' </summary>
     Private Const ReminderSyncMinSeconds As Integer = 300
     Private _workspaceCatalogAuditIssues() As String
-    Private _workspaceCatalogAuditResult As SilaWorkspaceRibbonProjectionAuditResult
+    Private _workspaceCatalogAuditResult As VelratoWorkspaceRibbonProjectionAuditResult
     Private _workspaceCatalogSessionKey As String
     Private _workspaceCatalogBuildStamp As String
     Private _permissionLayoutOnly As Boolean
-    Private ReadOnly _workspaceAuthorizationMemo As Dictionary(Of SilaWorkspaceModuleDefinition, KeyValuePair(Of String, SilaWorkspaceAuthorizationSnapshot))
+    Private ReadOnly _workspaceAuthorizationMemo As Dictionary(Of VelratoWorkspaceModuleDefinition, KeyValuePair(Of String, SilaWorkspaceAuthorizationSnapshot))
     Private _workspaceRibbonItemIndex As Dictionary(Of String, DevExpress.XtraBars.BarItem)
     Private _workspaceRibbonItemIndexCount As Integer
     Private _workspaceReflectedCatalogPages As List(Of DevExpress.XtraBars.Ribbon.RibbonPage)
@@ -190,14 +190,14 @@ Partial Public Class FrmMain
     Private _workspacePendingCommandUntil As Date
     Private _workspaceMainTitleBarStateCaptured As Boolean
     Private _classicRibbonVisibility As DevExpress.XtraBars.Ribbon.RibbonVisibility
-    Private ReadOnly _workspaceNavigationService As SilaWorkspaceNavigationService
+    Private ReadOnly _workspaceNavigationService As VelratoWorkspaceNavigationService
     Private _workspaceSynchronizingSelection As Boolean
     Private _workspacePreparedSessionKey As String
     Private _workspaceHomePreparation As System.Threading.Tasks.Task
-    Private _workspaceContentTransitionCoordinator As SilaWorkspaceNavigationTransitionCoordinator
+    Private _workspaceContentTransitionCoordinator As VelratoWorkspaceNavigationTransitionCoordinator
     Private _workspaceContentTransitionOwner As System.Windows.Forms.Control
     Private _workspaceTabThemeAttached As Boolean
-    Private ReadOnly _workspaceShortcutService As SilaWorkspaceSessionShortcutService
+    Private ReadOnly _workspaceShortcutService As VelratoWorkspaceSessionShortcutService
     Private ReadOnly _workspaceResolvedShortcuts As Generic.List(Of SilaWorkspaceShortcutDefinition)
     ''' <summary>
     ''' Each cached DataRow keeps its whole DataTable reachable, so this cache can hold far more
@@ -205,11 +205,11 @@ Partial Public Class FrmMain
     ''' </summary>
     Private ReadOnly _workspaceShortcutSheets As Generic.Dictionary(Of Integer, DataRow)
     Private ReadOnly _workspaceShortcutDocumentTypeNames As Generic.Dictionary(Of Integer, String)
-    Private ReadOnly _workspaceShortcutBinders As Dictionary(Of System.Windows.Forms.Form, SilaWorkspaceShortcutRibbonBinder)
+    Private ReadOnly _workspaceShortcutBinders As Dictionary(Of System.Windows.Forms.Form, VelratoWorkspaceShortcutRibbonBinder)
     Private ReadOnly _workspaceRoutes As Dictionary(Of System.Windows.Forms.Form, SilaWorkspaceRouteDescriptor)
     Private _workspaceCurrentRoute As SilaWorkspaceRouteDescriptor
     Private _workspaceShortcutRefreshVersion As Integer
-    Private _workspaceShortcutSessionKey As SilaWorkspaceShortcutSessionKey
+    Private _workspaceShortcutSessionKey As VelratoWorkspaceShortcutSessionKey
     ''' <summary>
     ''' Components added to this container are disposed when the container is disposed.
     ''' </summary>
@@ -304,7 +304,7 @@ Partial Public Class FrmMain
 
     Private _useSilaWorkspace As Boolean
     Private _shellDisplayState As SilaMainShellDisplayState
-    Private _mainShellTransitionCoordinator As SilaWorkspaceNavigationTransitionCoordinator
+    Private _mainShellTransitionCoordinator As VelratoWorkspaceNavigationTransitionCoordinator
 
     Private ClassicMainShellStateCaptured As Boolean
     Private WorkspaceMainShellApplied As Boolean
@@ -325,7 +325,7 @@ Partial Public Class FrmMain
     Private ReadOnly WorkspaceRibbonGroupVisibleState As Dictionary(Of String, Boolean)
     Private ReadOnly WorkspaceRibbonItemEnabledState As Dictionary(Of String, Boolean)
     Private ReadOnly WorkspaceRibbonItemVisibilityState As Dictionary(Of String, DevExpress.XtraBars.BarItemVisibility)
-    Private ReadOnly WorkspaceModules As Dictionary(Of String, SilaWorkspaceModuleDefinition)
+    Private ReadOnly WorkspaceModules As Dictionary(Of String, VelratoWorkspaceModuleDefinition)
     Private ReadOnly WorkspaceShortcutRibbonItems As HashSet(Of String)
 
     Private Const SalesModuleType As String = "Sales"

@@ -67,7 +67,7 @@ Partial Public Class FrmMainDeviceServices
     Private NotInheritable Class Snapshot
         Public Claim As SilaMainDeviceClaimSnapshot
         Public Schedule As SilaBackupSchedule
-        Public ServiceState As SilaServiceInstaller.ServiceState
+        Public ServiceState As VelratoServiceInstaller.ServiceState
         Public Companies As New List(Of Object)
         Public BackupFolder As String = String.Empty
         Public Problem As String = String.Empty
@@ -77,7 +77,7 @@ Partial Public Class FrmMainDeviceServices
         Public DeskSlimmingOn As Boolean
         Public WorkerAlive As Boolean
         Public WorkerStatus As String = String.Empty
-        Public Kinds As New List(Of SilaServiceJobKindRow)
+        Public Kinds As New List(Of VelratoServiceJobKindRow)
         Public Depths As Dictionary(Of String, Integer)
     End Class
 
@@ -94,7 +94,7 @@ Partial Public Class FrmMainDeviceServices
     ''' records its failure in Problem. A failed jobs read just leaves JobsReady False.
     ''' </summary>
     Private Shared Function CaptureState(companyConnection As String) As Snapshot
-        Dim data As New Snapshot With {.ServiceState = SilaServiceInstaller.QueryState()}
+        Dim data As New Snapshot With {.ServiceState = VelratoServiceInstaller.QueryState()}
         ' With no open company, only the service state, backup folder, web server version and
         ' company list are filled.
         If companyConnection.Length > 0 Then
@@ -118,7 +118,7 @@ Partial Public Class FrmMainDeviceServices
             End Try
         End If
         Try
-            data.BackupFolder = SilaServiceConnectionConfig.Load().BackupFolder(Application.StartupPath)
+            data.BackupFolder = VelratoServiceConnectionConfig.Load().BackupFolder(Application.StartupPath)
         Catch
         End Try
         Try
@@ -132,7 +132,7 @@ Partial Public Class FrmMainDeviceServices
         ' Nothing means the registry could not be used, so the list falls back to the per-company
         ' status files written locally.
         If registryRows Is Nothing Then
-            For Each status As SilaServiceCompanyStatus In statuses.Values
+            For Each status As VelratoServiceCompanyStatus In statuses.Values
                 data.Companies.Add(New With {.Company = status.Database, .State = status.State,
                                              .Detail = If(String.IsNullOrWhiteSpace(status.Detail),
                                                           FirstLine(status.Workers), status.Detail),
@@ -159,7 +159,7 @@ Partial Public Class FrmMainDeviceServices
     Private Shared Function ReadRegistryCompanies() As List(Of RegistryCompany)
         Try
             If SilaCloudRuntime.IsOnline OrElse String.IsNullOrWhiteSpace(My.Settings.server_name) Then Return Nothing
-            Dim config As New SilaServiceConnectionConfig With {
+            Dim config As New VelratoServiceConnectionConfig With {
                 .ServerName = My.Settings.server_name,
                 .UserName = My.Settings.name_sa,
                 .Password = My.Settings.pas_sa,
@@ -222,12 +222,12 @@ Partial Public Class FrmMainDeviceServices
     ''' replaces an earlier one. An I/O error part-way through returns whatever was collected before
     ''' it.
     ''' </summary>
-    Private Shared Function ReadServiceStatuses() As Dictionary(Of String, SilaServiceCompanyStatus)
-        Dim result As New Dictionary(Of String, SilaServiceCompanyStatus)(StringComparer.OrdinalIgnoreCase)
+    Private Shared Function ReadServiceStatuses() As Dictionary(Of String, VelratoServiceCompanyStatus)
+        Dim result As New Dictionary(Of String, VelratoServiceCompanyStatus)(StringComparer.OrdinalIgnoreCase)
         Try
             If IO.Directory.Exists(SilaServicePaths.StatusFolder) Then
                 For Each file As String In IO.Directory.GetFiles(SilaServicePaths.StatusFolder, "company-*.json")
-                    Dim status As SilaServiceCompanyStatus = SilaServicePaths.ReadJson(Of SilaServiceCompanyStatus)(file)
+                    Dim status As VelratoServiceCompanyStatus = SilaServicePaths.ReadJson(Of VelratoServiceCompanyStatus)(file)
                     If status IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(status.Database) Then
                         result(status.Database) = status
                     End If
@@ -243,7 +243,7 @@ Partial Public Class FrmMainDeviceServices
     ''' local service status is appended whichever branch applies. Updated stays empty unless a
     ''' heartbeat exists.
     ''' </summary>
-    Private Shared Function CompanyRow(row As RegistryCompany, statuses As Dictionary(Of String, SilaServiceCompanyStatus)) As Object
+    Private Shared Function CompanyRow(row As RegistryCompany, statuses As Dictionary(Of String, VelratoServiceCompanyStatus)) As Object
         Dim claim As SilaMainDeviceClaimSnapshot = row.Claim
         Dim state As String
         Dim details As New List(Of String)
@@ -272,7 +272,7 @@ Partial Public Class FrmMainDeviceServices
             End If
             If claim.LastHeartbeatUtc.HasValue Then updated = claim.LastHeartbeatUtc.Value.ToLocalTime.ToString("yyyy/MM/dd HH:mm")
         End If
-        Dim item As SilaServiceCompanyStatus = Nothing
+        Dim item As VelratoServiceCompanyStatus = Nothing
         If statuses.TryGetValue(row.Database, item) Then
             details.Add("عملية الخدمة: " & item.State & If(String.IsNullOrWhiteSpace(item.Detail), "", " — " & item.Detail))
         End If
@@ -320,7 +320,7 @@ Partial Public Class FrmMainDeviceServices
         HeartbeatValue.Text = If(claim Is Nothing OrElse claim.LastHeartbeatUtc Is Nothing, "—",
             claim.LastHeartbeatUtc.Value.ToLocalTime.ToString("yyyy/MM/dd HH:mm:ss"))
 
-        ServiceStateValue.Text = SilaServiceInstaller.StateCaption(data.ServiceState)
+        ServiceStateValue.Text = VelratoServiceInstaller.StateCaption(data.ServiceState)
         LicenseValue.Text = LicenseCaption(If(claim Is Nothing, String.Empty, claim.LicenseKind))
         CompaniesGrid.DataSource = data.Companies
         ' The service's own worker text is shown only while the service is alive and has reported
@@ -415,7 +415,7 @@ Partial Public Class FrmMainDeviceServices
                 ' A kind missing from the depth map shows 0 pending, because TryGetValue leaves
                 ' the default.
                 Dim depths As Dictionary(Of String, Integer) = If(data.Depths, New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase))
-                For Each row As SilaServiceJobKindRow In If(data.Kinds, New List(Of SilaServiceJobKindRow))
+                For Each row As VelratoServiceJobKindRow In If(data.Kinds, New List(Of VelratoServiceJobKindRow))
                     Dim pending As Integer
                     depths.TryGetValue(row.Kind, pending)
                     rows.Add(New JobRow With {
@@ -519,7 +519,7 @@ Partial Public Class FrmMainDeviceServices
     ''' wait.
     ''' </summary>
     Private Shared Function BackupHint(data As Snapshot, claim As SilaMainDeviceClaimSnapshot) As String
-        If data.ServiceState = SilaServiceInstaller.ServiceState.NotInstalled Then Return "يعمل النسخ التلقائي من خدمة سيلا؛ ثبّت الخدمة على الجهاز الرئيسي."
+        If data.ServiceState = VelratoServiceInstaller.ServiceState.NotInstalled Then Return "يعمل النسخ التلقائي من خدمة سيلا؛ ثبّت الخدمة على الجهاز الرئيسي."
         If claim IsNot Nothing AndAlso Not SilaMainDeviceClaimPolicy.BackupAllowed(claim.LicenseKind) _
             Then Return "ينتظر تأكيد ترخيص دائم أو اشتراك."
         Return "بانتظار الموعد التالي."
@@ -707,7 +707,7 @@ Partial Public Class FrmMainDeviceServices
             My.Settings.Save()
             TelvaBexModule.IsMainServer = True
             ' The in-process host retries only when the Windows service is not installed.
-            If SilaServiceInstaller.QueryState() = SilaServiceInstaller.ServiceState.NotInstalled Then
+            If VelratoServiceInstaller.QueryState() = VelratoServiceInstaller.ServiceState.NotInstalled Then
                 SilaResidentServiceHost.RetryNow()
             End If
             StatusLabel.Text = "تم الطلب. يصبح هذا الجهاز رئيسيًا خلال دقيقة (أو فور تنحي الجهاز الحالي)."
@@ -786,14 +786,14 @@ Partial Public Class FrmMainDeviceServices
                                                     End Try
                                                 End If
                                             End Sub
-        Dim report As SilaWebRepairReport = Nothing
+        Dim report As VelratoWebRepairReport = Nothing
         Try
             ' There is no cancellation, so closing the form does not stop the repair run.
             report = Await Task.Run(Function() SilaMainDeviceRepair.Run(host, questions, progress, Threading.CancellationToken.None))
         Catch ex As Exception
             ' A thrown exception still produces a report, so the summary and the refresh below
             ' always run.
-            report = New SilaWebRepairReport With {.Ok = False, .Summary = "توقف «إصلاح وتشغيل»: " & ex.Message}
+            report = New VelratoWebRepairReport With {.Ok = False, .Summary = "توقف «إصلاح وتشغيل»: " & ex.Message}
         Finally
             _repairBusy = False
         End Try

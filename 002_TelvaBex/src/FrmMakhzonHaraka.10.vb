@@ -33,7 +33,7 @@ Partial Public Class FrmMakhzonHaraka
                 Return
             End If
 
-            Dim numberFormatSnapshot = SilaNumberFormat.Capture(OBJ.SQLconn.ConnectionString)
+            Dim numberFormatSnapshot = VelratoNumberFormat.Capture(OBJ.SQLconn.ConnectionString)
             ' The report takes its rows from GridView1 rather than running its own query.
             Dim groupedData = SilaInventoryReportQueryPolicy.GroupMovementRows(SilaInventoryReportQueryPolicy.CopyFilteredRows(GridView1))
             Dim report As New RptMakhzonHarakaGroup() With {.DataSource = groupedData}

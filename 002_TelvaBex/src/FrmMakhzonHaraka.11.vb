@@ -26,7 +26,7 @@ Partial Public Class FrmMakhzonHaraka
         ' Connection, number format, user and authorization scope are captured before the await
         ' and compared again before the report is shown.
         Dim sqlConnectionString As String = OBJ.SQLconn.ConnectionString
-        Dim numberFormatSnapshot = SilaNumberFormat.Capture(sqlConnectionString)
+        Dim numberFormatSnapshot = VelratoNumberFormat.Capture(sqlConnectionString)
         Dim signedUserId As Long = CLng(OBJ.ToDec(User))
         Dim authorization = SilaWorkspaceAuthorizationService.CurrentScopeIdentity()
         _reportQueryRunning = True

@@ -63,7 +63,7 @@ Partial Public Class FrmMakhzonHaraka
         End If
 
         If _reportFilterPresentation Is Nothing Then
-            _reportFilterPresentation = New VelratoReportFilterPresentation(ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary, ReportFilterDrawer, BtnReportFilters, BtnPinReportFilters, ReportDrawerLayout, BtnSearch, Nothing)
+            _reportFilterPresentation = New SilaReportFilterPresentation(ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary, ReportFilterDrawer, BtnReportFilters, BtnPinReportFilters, ReportDrawerLayout, BtnSearch, Nothing)
         End If
 
         If _reportFooterPresenter Is Nothing Then
@@ -112,8 +112,8 @@ Partial Public Class FrmMakhzonHaraka
     ''' <summary>
     ''' With no filter controller, only the category limits the scope.
     ''' </summary>
-    Private Function CurrentItemScope() As VelratoItemMasterQueryFilter
-        Return New VelratoItemMasterQueryFilter With {
+    Private Function CurrentItemScope() As SilaItemMasterQueryFilter
+        Return New SilaItemMasterQueryFilter With {
             .ItemCategoryID = _selectedItemCategoryID,
             .ItemFilterGroupID = If(_itemFilterController Is Nothing, Nothing, _itemFilterController.SelectedGroupID),
             .ItemFilterClassificationID = If(_itemFilterController Is Nothing, Nothing, _itemFilterController.SelectedClassificationID)}

@@ -260,11 +260,11 @@ Partial Public Class FrmMakhzonHaraka
         End Get
     End Property
 
-    Private Function ColumnPlan() As SilaReportColumnPlan
+    Private Function ColumnPlan() As VelratoReportColumnPlan
         ' The plan is attached once and cached. MovementLayoutVersion is read only at this point,
         ' so a later change in manufacturing selection does not change the version the plan holds.
         If _columnPlan Is Nothing Then
-            _columnPlan = SilaReportColumnPlan.Attach(Me,
+            _columnPlan = VelratoReportColumnPlan.Attach(Me,
                 GridView1,
                 MovementLayoutVersion,
                 AddressOf MovementColumnOrder,

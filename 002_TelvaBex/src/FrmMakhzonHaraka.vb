@@ -69,7 +69,7 @@ Partial Public Class FrmMakhzonHaraka
 
     Private _manufacturingSelectionMode As Boolean
     Private _reportFilterPresentation As SilaReportFilterPresentation
-    Private _reportFooterPresenter As SilaInventoryReportFooterPresenter
+    Private _reportFooterPresenter As VelratoInventoryReportFooterPresenter
     Private _reportNumberGrid As IDisposable
     Private _appliedReportFilterTitle As String
 
@@ -97,5 +97,5 @@ Partial Public Class FrmMakhzonHaraka
     Private _orderLegacyReady As Boolean
     Dim IsSlahiaForm
 
-    Private _columnPlan As SilaReportColumnPlan
+    Private _columnPlan As VelratoReportColumnPlan
 End Class

@@ -90,13 +90,13 @@ Partial Public Class FrmMakhzonMelsavel
         End If
 
         If _reportFooterPresenter Is Nothing Then
-            _reportFooterPresenter = New SilaInventoryReportFooterPresenter(GridView1, ReportStatisticsHost)
+            _reportFooterPresenter = New VelratoInventoryReportFooterPresenter(GridView1, ReportStatisticsHost)
             _reportFooterPresenter.Attach(colItemMelsavel)
             ' The connection string is captured once for number formatting. The lambda passed
             ' below reads the current one each time it is called.
             Dim connectionString As String = TelvaBexModule.OBJ.SQLconn.ConnectionString
-            Dim caret = SilaNumberFormat.Capture(connectionString)
-            Dim formatVisibility As Func(Of Boolean) = Function() SilaNumberFormat.IsVisible(caret)
+            Dim caret = VelratoNumberFormat.Capture(connectionString)
+            Dim formatVisibility As Func(Of Boolean) = Function() VelratoNumberFormat.IsVisible(caret)
             _reportFooterPresenter.ConfigureCapturedNumbers(caret, formatVisibility)
             _reportNumberGrid = SilaNumberDisplayHooks.AttachGridCaptured(
                 Me,
@@ -357,9 +357,9 @@ Partial Public Class FrmMakhzonMelsavel
             RefreshBalanceFooter()
         End Try
     End Sub
-    Private Function ColumnPlan() As SilaReportColumnPlan
+    Private Function ColumnPlan() As VelratoReportColumnPlan
         If _columnPlan Is Nothing Then
-            _columnPlan = SilaReportColumnPlan.Attach(
+            _columnPlan = VelratoReportColumnPlan.Attach(
                 Me,
                 GridView1,
                 StockValueLayoutVersion,

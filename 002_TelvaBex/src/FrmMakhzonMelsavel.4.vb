@@ -246,10 +246,10 @@ Partial Public Class FrmMakhzonMelsavel
         BtnPrint.Select()
     End Sub
 
-    Private Function BuildPrintFrame(ByVal company As SilaReportFrameCompany) As SilaReportFrameInfo
+    Private Function BuildPrintFrame(ByVal company As VelratoReportFrameCompany) As VelratoReportFrameInfo
         EnsureReportPresentation()
 
-        Dim frame As New SilaReportFrameInfo() With {
+        Dim frame As New VelratoReportFrameInfo() With {
             .Title = "تقرير قيمة المخزون حسب " & ReportType.Text,
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = [Now],
@@ -270,7 +270,7 @@ Partial Public Class FrmMakhzonMelsavel
         Return frame
     End Function
 
-    Friend Function BuildPrintLink(Optional company As SilaReportFrameCompany = Nothing) _
+    Friend Function BuildPrintLink(Optional company As VelratoReportFrameCompany = Nothing) _
         As DevExpress.XtraPrinting.PrintableComponentLink
 
         Dim ps As New DevExpress.XtraPrinting.PrintingSystem()

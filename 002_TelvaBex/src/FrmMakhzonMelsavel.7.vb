@@ -15,7 +15,7 @@ Imports Newtonsoft.Json
 
 Partial Public Class FrmMakhzonMelsavel
     Partial Friend NotInheritable Class SnapshotConnectionCheck
-        Public Snapshot As SilaNumberFormat.Snapshot
+        Public Snapshot As VelratoNumberFormat.Snapshot
 
         Friend Function BelongsToCurrentConnection() As Boolean
             Return Snapshot.BelongsTo(TelvaBexModule.OBJ.SQLconn.ConnectionString)

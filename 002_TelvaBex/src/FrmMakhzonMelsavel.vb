@@ -93,7 +93,7 @@ Partial Public Class FrmMakhzonMelsavel
     ''' This and the fields below start at their type defaults: Nothing for references, False for
     ''' Booleans and 0 for Integers.
     ''' </summary>
-    Private _reportFooterPresenter As SilaInventoryReportFooterPresenter
+    Private _reportFooterPresenter As VelratoInventoryReportFooterPresenter
     ''' <summary>
     ''' Typed only as IDisposable, so nothing beyond Dispose can be called through this field
     ''' without a cast.
@@ -159,7 +159,7 @@ Partial Public Class FrmMakhzonMelsavel
     ''' Being a Const, any change to this text takes effect only after recompiling.
     ''' </summary>
     Private Const StockValueLayoutVersion As String = "S-C1486"
-    Private _columnPlan As SilaReportColumnPlan
+    Private _columnPlan As VelratoReportColumnPlan
     Private _storeIsSlahiaForm As Boolean
     Private _showStorePurchaseCost As Boolean
 

@@ -180,7 +180,7 @@ Partial Public Class FrmManufacturingDemandPreview
             Return
         End If
         ' Added to the shared selection, so every later preview includes this invoice.
-        _selection.ReturnCandidateInvoices.Add(New SilaManufacturingDemandInvoiceKey With {
+        _selection.ReturnCandidateInvoices.Add(New VelratoManufacturingDemandInvoiceKey With {
             .DocumentType = book, .FatoraID = invoice})
         ' Typed quantities are collected first so they survive the reload.
         ReloadPreview(CollectReturnMaps())

@@ -275,10 +275,10 @@ Partial Public Class FrmManufacturingDemandPreview
         If _preview Is Nothing Then Exit Sub
         ' Math.Max maps an index of -1 to the first allocation mode. Only the mode on the existing
         ' preview changes; nothing is reloaded.
-        _preview.AllocationMode = CType(Math.Max(0, _allocationMode.SelectedIndex), VelratoInvoiceExpenseAllocationMode)
+        _preview.AllocationMode = CType(Math.Max(0, _allocationMode.SelectedIndex), SilaInvoiceExpenseAllocationMode)
         ' The column is looked up by this name, so the products view must contain an
         ' OverheadPercent column.
-        _productsView.Columns("OverheadPercent").Visible = _preview.AllocationMode = VelratoInvoiceExpenseAllocationMode.ByPercentage
+        _productsView.Columns("OverheadPercent").Visible = _preview.AllocationMode = SilaInvoiceExpenseAllocationMode.ByPercentage
         UpdateStatus()
     End Sub
 

@@ -193,7 +193,7 @@ Partial Public Class FrmMarbleCatalog
                 Dim unit = CInt(rate.WageUnit)
                 ' The editable WageUnit cell is DBNull unless the wage kind is Value.
                 ' WageUnitStored always keeps the catalog's unit.
-                Dim hasSellingWage = rate.WageKind = VelratoMarbleRateKind.Value
+                Dim hasSellingWage = rate.WageKind = SilaMarbleRateKind.Value
                 _rates.Rows.Add(rate.ServiceItemID, rate.TechnicianTreeID,
                                 If(_allowWages, VelratoMarbleMath.RateText(rate.WageKind, rate.WageRate), ""),
                                 If(hasSellingWage, DirectCast(unit, Object), DBNull.Value), unit,

@@ -217,8 +217,8 @@ Partial Public Class FrmMarbleCatalog
         GridViewRates.SetRowCellValue(e.RowHandle, colRateServiceID, FocusedServiceID())
     End Sub
 
-    Private Function RateKindOfCell(handle As Integer) As VelratoMarbleRateKind
-        Dim kind As VelratoMarbleRateKind
+    Private Function RateKindOfCell(handle As Integer) As SilaMarbleRateKind
+        Dim kind As SilaMarbleRateKind
         Dim unused As Decimal
         VelratoMarbleMath.ParseRate(Txt(GridViewRates.GetRowCellValue(handle, colRateText)), kind, unused)
         Return kind
@@ -237,7 +237,7 @@ Partial Public Class FrmMarbleCatalog
         If GridViewRates.FocusedColumn Is colTechnicianName AndAlso handle <> GridControl.NewItemRowHandle Then
             e.Cancel = True
         End If
-        If GridViewRates.FocusedColumn Is colWageUnit AndAlso RateKindOfCell(handle) = VelratoMarbleRateKind.Percent Then
+        If GridViewRates.FocusedColumn Is colWageUnit AndAlso RateKindOfCell(handle) = SilaMarbleRateKind.Percent Then
             e.Cancel = True
         End If
         If handle = GridControl.NewItemRowHandle AndAlso FocusedServiceRow() Is Nothing Then
@@ -247,7 +247,7 @@ Partial Public Class FrmMarbleCatalog
 
     Private Sub RatesValidatingEditor(sender As Object, e As DevExpress.XtraEditors.Controls.BaseContainerValidateEditorEventArgs) Handles GridViewRates.ValidatingEditor
         Dim text As String
-        Dim kind As VelratoMarbleRateKind
+        Dim kind As SilaMarbleRateKind
         Dim kindValue As Decimal
         If GridViewRates.FocusedColumn Is colRateText Then
             text = Txt(e.Value).Trim
@@ -280,14 +280,14 @@ Partial Public Class FrmMarbleCatalog
         If _binding OrElse e.Column IsNot colRateText Then
             Exit Sub
         End If
-        Dim kind As VelratoMarbleRateKind
+        Dim kind As SilaMarbleRateKind
         Dim kindValue As Decimal
         VelratoMarbleMath.ParseRate(Txt(e.Value), kind, kindValue)
         Dim row As DataRow = If(e.RowHandle = GridControl.NewItemRowHandle, Nothing, GridViewRates.GetDataRow(e.RowHandle))
 
         _binding = True
         Try
-            If kind = VelratoMarbleRateKind.Percent Then
+            If kind = SilaMarbleRateKind.Percent Then
                 GridViewRates.SetRowCellValue(e.RowHandle, colWageUnit, DBNull.Value)
             ElseIf GridViewRates.GetRowCellValue(e.RowHandle, colWageUnit) Is DBNull.Value Then
                 GridViewRates.SetRowCellValue(e.RowHandle, colWageUnit, If(row Is Nothing, 0, CInt(Lng(row("WageUnitStored")))))
@@ -305,7 +305,7 @@ Partial Public Class FrmMarbleCatalog
         GridViewRates.ClearColumnErrors()
         Dim technicianID As Long = Lng(GridViewRates.GetRowCellValue(e.RowHandle, colTechnicianName))
         Dim text As String = Txt(GridViewRates.GetRowCellValue(e.RowHandle, colRateText)).Trim
-        Dim kind As VelratoMarbleRateKind
+        Dim kind As SilaMarbleRateKind
         Dim rateValue As Decimal
 
         If technicianID <= 0 Then
@@ -357,13 +357,13 @@ Partial Public Class FrmMarbleCatalog
         End If
 
         Dim isNew As Boolean = Lng(row("EditSeq")) = 0 AndAlso Not _catalog.TechnicianRates.Any(Function(r) r.ServiceItemID = Lng(row("ServiceItemID")) AndAlso r.TechnicianTreeID = Lng(row("TechnicianTreeID")))
-        Dim kind As VelratoMarbleRateKind
+        Dim kind As SilaMarbleRateKind
         Dim rateValue As Decimal
         VelratoMarbleMath.ParseRate(Txt(row("WageRateText")), kind, rateValue)
 
         ' For amount rates the chosen unit is remembered in WageUnitStored, so it can be restored
         ' after the rate is switched to percent and back.
-        If kind = VelratoMarbleRateKind.Amount AndAlso Not row.IsNull("WageUnit") Then
+        If kind = SilaMarbleRateKind.Amount AndAlso Not row.IsNull("WageUnit") Then
             _binding = True
             Try
                 row("WageUnitStored") = row("WageUnit")
@@ -391,13 +391,13 @@ Partial Public Class FrmMarbleCatalog
 
     Private Function RateJobFor(row As DataRow) As SaveJob
         row("EditSeq") = CInt(Lng(row("EditSeq"))) + 1
-        Dim kind As VelratoMarbleRateKind
+        Dim kind As SilaMarbleRateKind
         Dim rateValue As Decimal
         VelratoMarbleMath.ParseRate(Txt(row("WageRateText")), kind, rateValue)
 
         ' Percent rates and rows with no unit fall back to the stored unit, so the tariff always
         ' has a unit value.
-        Dim wageUnit As Integer = If(kind = VelratoMarbleRateKind.Percent OrElse row.IsNull("WageUnit"), CInt(Lng(row("WageUnitStored"))), CInt(Lng(row("WageUnit"))))
+        Dim wageUnit As Integer = If(kind = SilaMarbleRateKind.Percent OrElse row.IsNull("WageUnit"), CInt(Lng(row("WageUnitStored"))), CInt(Lng(row("WageUnit"))))
         Dim technicianName As String = TechnicianNameOf(Lng(row("TechnicianTreeID")))
         Dim tariff As New VelratoMarbleTechnicianRate
         tariff.ServiceItemID = Lng(row("ServiceItemID"))

@@ -12,7 +12,7 @@ Partial Public Class FrmMarbleCatalog
 
 #Region "نتائج الحفظ"
     ''' <summary>بعد حفظ مصنعية: تحديث الذاكرة وتصفير حالة السطر.</summary>
-    Private Sub OnServiceSaved(ByVal job As SaveJob, ByVal change As SilaMarbleCatalogChange)
+    Private Sub OnServiceSaved(ByVal job As SaveJob, ByVal change As VelratoMarbleCatalogChange)
         Dim saved = If(change Is Nothing OrElse change.Service Is Nothing, job.Definition, change.Service)
         ' An existing entry is updated field by field, so the list keeps the same object and its
         ' AddedAt is untouched.
@@ -63,7 +63,7 @@ Partial Public Class FrmMarbleCatalog
     End Sub
 
     ''' <summary>بعد حفظ فني: تحديث الذاكرة وتصفير حالة السطر.</summary>
-    Private Sub OnRateSaved(ByVal job As SaveJob, ByVal change As SilaMarbleCatalogChange)
+    Private Sub OnRateSaved(ByVal job As SaveJob, ByVal change As VelratoMarbleCatalogChange)
         ' Only the first returned rate is used. With no change, or an empty one, the queued
         ' job.Tariff is stored instead.
         Dim saved = If(change Is Nothing OrElse change.TechnicianRates.Count = 0, job.Tariff, change.TechnicianRates(0))
@@ -90,7 +90,7 @@ Partial Public Class FrmMarbleCatalog
     End Sub
 
     ''' <summary>بعد حذف فني من المصنعية.</summary>
-    Private Sub OnRateDeleted(ByVal job As SaveJob, ByVal change As SilaMarbleCatalogChange)
+    Private Sub OnRateDeleted(ByVal job As SaveJob, ByVal change As VelratoMarbleCatalogChange)
         _catalog.TechnicianRates.RemoveAll(Function(r) r.ServiceItemID = job.ServiceID AndAlso r.TechnicianTreeID = job.TechnicianID)
         If job.Row IsNot Nothing Then
             DropRow(_rates, job.Row)
@@ -103,7 +103,7 @@ Partial Public Class FrmMarbleCatalog
     ''' بعد حذف مصنعية: إن كانت مستعملة في فواتير فهي موقوفة لا محذوفة،
     ''' وإلا تُزال هي وفنيوها من الذاكرة ومن الشبكتين.
     ''' </summary>
-    Private Sub OnServiceRemoved(ByVal job As SaveJob, ByVal change As SilaMarbleCatalogChange)
+    Private Sub OnServiceRemoved(ByVal job As SaveJob, ByVal change As VelratoMarbleCatalogChange)
         ' A missing change is treated as a real deletion. Only a DisabledInUse outcome keeps the
         ' service, marks it disabled in memory and in the grid, and leaves its technicians in
         ' place.
@@ -150,11 +150,11 @@ Partial Public Class FrmMarbleCatalog
     End Sub
 
     ''' <summary>بعد نسخ الفنيين الناقصين: يُضاف كل فني جديد إلى الذاكرة وإلى شبكة الفنيين.</summary>
-    Private Sub OnRatesCopied(ByVal job As SaveJob, ByVal change As SilaMarbleCatalogChange)
-        Dim copied As List(Of SilaMarbleTechnicianRate) = If(change Is Nothing, New List(Of SilaMarbleTechnicianRate)(), change.TechnicianRates)
+    Private Sub OnRatesCopied(ByVal job As SaveJob, ByVal change As VelratoMarbleCatalogChange)
+        Dim copied As List(Of VelratoMarbleTechnicianRate) = If(change Is Nothing, New List(Of VelratoMarbleTechnicianRate)(), change.TechnicianRates)
         _binding = True
         Try
-            For Each rate As SilaMarbleTechnicianRate In copied
+            For Each rate As VelratoMarbleTechnicianRate In copied
                 ' Rates already in the catalog for the same service and technician are skipped, so
                 ' repeating a copy adds no duplicates.
                 If Not _catalog.TechnicianRates.Any(Function(x) x.ServiceItemID = rate.ServiceItemID AndAlso

@@ -23,7 +23,7 @@ Partial Class FrmMarbleDailyWage
         Me.components = New System.ComponentModel.Container()
         Me.GroupData = New DevExpress.XtraEditors.GroupControl()
         Me.LblTitel = New DevExpress.XtraEditors.LabelControl()
-        Me.ClassificationEditor = New TelvaBex.SilaDocumentClassificationEditor()
+        Me.ClassificationEditor = New TelvaBex.VelratoDocumentClassificationEditor()
         Me.WorkerID = New DevExpress.XtraEditors.TextEdit()
         Me.WorkerName = New DevExpress.XtraEditors.ComboBoxEdit()
         Me.WorkDate = New DevExpress.XtraEditors.DateEdit()
@@ -348,7 +348,7 @@ Partial Class FrmMarbleDailyWage
     End Sub
 
     Friend WithEvents LblTitel As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents ClassificationEditor As SilaDocumentClassificationEditor
+    Friend WithEvents ClassificationEditor As VelratoDocumentClassificationEditor
 
     Friend WithEvents GroupData As DevExpress.XtraEditors.GroupControl
     Friend WithEvents WorkerID As DevExpress.XtraEditors.TextEdit

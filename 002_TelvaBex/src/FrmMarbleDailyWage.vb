@@ -1,7 +1,7 @@
 Imports DevExpress.XtraEditors
 
 Public Class FrmMarbleDailyWage
-    Private _catalog As New SilaMarbleCatalog()
+    Private _catalog As New VelratoMarbleCatalog()
     Private _authorized As Boolean
     Private _scope As String
     Private _busy As Boolean
@@ -26,9 +26,9 @@ Public Class FrmMarbleDailyWage
         DayRate.Text = "0"
     End Sub
 
-    Public Sub Configure(catalog As SilaMarbleCatalog, authorized As Boolean, Optional technicianTreeID As Long = 0L)
+    Public Sub Configure(catalog As VelratoMarbleCatalog, authorized As Boolean, Optional technicianTreeID As Long = 0L)
         ' A Nothing catalog becomes an empty one, so later lookups find no technicians.
-        _catalog = If(catalog, New SilaMarbleCatalog())
+        _catalog = If(catalog, New VelratoMarbleCatalog())
         _authorized = authorized
         _scope = SilaWorkspaceAuthorizationService.CurrentScopeIdentity()
         BtnSave.Visible = authorized
@@ -40,7 +40,7 @@ Public Class FrmMarbleDailyWage
             SilaDocumentClassificationBinding.Attach(
                 Me,
                 ClassificationEditor,
-                Function() New SilaDocumentClassificationIdentity("journal", 0L, 0L),
+                Function() New VelratoDocumentClassificationIdentity("journal", 0L, 0L),
                 Function() If(Not _authorized OrElse _busy, "لا يمكن تغيير درجة السرية الآن.", ""),
                 Nothing,
                 WageNote)

@@ -17,9 +17,9 @@ Partial Public Class FrmMarbleEditor
 
     ' نطاق شركة الجلسة.
 
-    Public ReadOnly Property ResultDrafts As List(Of SilaMarbleGroupDraft)
+    Public ReadOnly Property ResultDrafts As List(Of VelratoMarbleGroupDraft)
         Get
-            Dim result As New List(Of SilaMarbleGroupDraft)()
+            Dim result As New List(Of VelratoMarbleGroupDraft)()
             For Each line In _lines
                 ' The opened line is returned even when unchanged, so the result always has at
                 ' least one draft; other lines come back only if marked changed.
@@ -65,8 +65,8 @@ Partial Public Class FrmMarbleEditor
     ''' Requires a non-empty list, a catalog, and a draft on every line; otherwise it throws before
     ''' any state is reset.
     ''' </summary>
-    Public Sub ConfigureLines(lines As IList(Of SilaMarbleEditorLine), currentLineID As Long,
-                              catalog As SilaMarbleCatalog, showWages As Boolean)
+    Public Sub ConfigureLines(lines As IList(Of VelratoMarbleEditorLine), currentLineID As Long,
+                              catalog As VelratoMarbleCatalog, showWages As Boolean)
         If lines Is Nothing OrElse lines.Count = 0 Then
             Throw New ArgumentException("لا توجد بنود للعرض.", NameOf(lines))
         End If
@@ -143,7 +143,7 @@ Partial Public Class FrmMarbleEditor
     End Sub
 
     ' اسم الصنف يُعرَض في العنوان وفوق الصفوف.
-    Private Sub ApplyItemName(lines As IList(Of SilaMarbleEditorLine))
+    Private Sub ApplyItemName(lines As IList(Of VelratoMarbleEditorLine))
         Dim name = ""
         For Each ln In lines
             ' The first line with a non-blank name wins; null lines and later names are ignored.
@@ -185,7 +185,7 @@ Partial Public Class FrmMarbleEditor
     End Function
 
     Private Sub FillLineRow(row As DataRow, line As LineState)
-        Dim d As SilaMarbleGroupDraft = line.Draft
+        Dim d As VelratoMarbleGroupDraft = line.Draft
         row("LineKey") = line.Key
         row("RowNumber") = line.Source.RowNumber
         row("LengthCm") = d.LengthCm

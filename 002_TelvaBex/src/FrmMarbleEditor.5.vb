@@ -8,8 +8,8 @@ Partial Public Class FrmMarbleEditor
 
 #Region "ضبط القص"
 
-    Public Sub ConfigureCut(options As IEnumerable(Of SilaMarbleCutWageOption))
-        _cutOptions = If(options Is Nothing, New List(Of SilaMarbleCutWageOption), options.ToList())
+    Public Sub ConfigureCut(options As IEnumerable(Of VelratoMarbleCutWageOption))
+        _cutOptions = If(options Is Nothing, New List(Of VelratoMarbleCutWageOption), options.ToList())
         _cutConfigured = True
 
         Dim dt As New DataTable()
@@ -37,7 +37,7 @@ Partial Public Class FrmMarbleEditor
                 ' line has a material. Edges start from the option's default only for linear-meter
                 ' rates, and are None otherwise.
                 If ln.Draft.MaterialLineID.HasValue AndAlso _cutOptions.Count = 1 Then
-                    ln.Draft.CutWage = New SilaMarbleCutWageDraft() With {
+                    ln.Draft.CutWage = New VelratoMarbleCutWageDraft() With {
                         .ItemNisbaID = _cutOptions(0).ItemNisbaID,
                         .TechnicianTreeID = _cutOptions(0).TechnicianTreeID,
                         .TechnicianName = _cutOptions(0).TechnicianName,
@@ -266,7 +266,7 @@ Partial Public Class FrmMarbleEditor
         End If
     End Sub
 
-    Private Function BuildCutWage() As SilaMarbleCutWageDraft
+    Private Function BuildCutWage() As VelratoMarbleCutWageDraft
         If Not _draft.MaterialLineID.HasValue Then Return Nothing
         ' With the panel inactive, the stored cut is returned as a copy and stays unchanged.
         If Not _cutActive Then Return CloneCut(_draft.CutWage)
@@ -276,7 +276,7 @@ Partial Public Class FrmMarbleEditor
         If worker <= 0 Then Return Nothing
         Dim o = CutOptionFor(worker)
         If o IsNot Nothing Then
-            Return New SilaMarbleCutWageDraft() With {
+            Return New VelratoMarbleCutWageDraft() With {
                 .ItemNisbaID = o.ItemNisbaID,
                 .TechnicianTreeID = o.TechnicianTreeID,
                 .TechnicianName = o.TechnicianName,
@@ -298,9 +298,9 @@ Partial Public Class FrmMarbleEditor
         Return Nothing
     End Function
 
-    Private Shared Function CloneCut(source As SilaMarbleCutWageDraft) As SilaMarbleCutWageDraft
+    Private Shared Function CloneCut(source As VelratoMarbleCutWageDraft) As VelratoMarbleCutWageDraft
         If source Is Nothing Then Return Nothing
-        Return New SilaMarbleCutWageDraft() With {
+        Return New VelratoMarbleCutWageDraft() With {
             .ItemNisbaID = source.ItemNisbaID,
             .TechnicianTreeID = source.TechnicianTreeID,
             .TechnicianName = source.TechnicianName,
@@ -364,7 +364,7 @@ Partial Public Class FrmMarbleEditor
             Function(x) Not Object.ReferenceEquals(x, _current)).ToList()
         If targets.Count = 0 Then Return 0
 
-        Dim wage As SilaMarbleCutWageDraft = BuildCutWage()
+        Dim wage As VelratoMarbleCutWageDraft = BuildCutWage()
         If wage Is Nothing Then Return 0
 
         Dim applied As Integer = 0
@@ -479,7 +479,7 @@ Partial Public Class FrmMarbleEditor
         End Get
     End Property
 
-    Private Function SketchOperationTarget() As SilaMarbleOperationDraft
+    Private Function SketchOperationTarget() As VelratoMarbleOperationDraft
         ' While the edges box holds focus, the sketch belongs to the piece, not to the focused
         ' operation.
         If _cutTargeted Then Return Nothing
@@ -496,7 +496,7 @@ Partial Public Class FrmMarbleEditor
         Return _draft.SketchMarkup
     End Function
 
-    Private Function SketchTitle(operation As SilaMarbleOperationDraft) As String
+    Private Function SketchTitle(operation As VelratoMarbleOperationDraft) As String
         Dim pieceName As String = If(_current Is Nothing OrElse String.IsNullOrWhiteSpace(_current.Source.ItemName),
                                      "القطعة", _current.Source.ItemName.Trim())
         Return If(operation Is Nothing OrElse String.IsNullOrWhiteSpace(operation.ServiceName), pieceName, operation.ServiceName.Trim()) &
@@ -592,7 +592,7 @@ Partial Public Class FrmMarbleEditor
 
     Public Property DocumentTypeSheet As Long
 
-    Public Property NetServiceAmountPreview As Func(Of SilaMarbleOperationDraft, Decimal)
+    Public Property NetServiceAmountPreview As Func(Of VelratoMarbleOperationDraft, Decimal)
 
     Public Property BaseCurrencyName As String
 
@@ -600,7 +600,7 @@ Partial Public Class FrmMarbleEditor
 
     Public Property IsReturnDocument As Boolean
 
-    Public ReadOnly Property ResultDraft As SilaMarbleGroupDraft
+    Public ReadOnly Property ResultDraft As VelratoMarbleGroupDraft
         Get
             ' The result is a copy without placeholder operations, and its cut is rebuilt from the
             ' panel, not taken from the stored draft.

@@ -8,8 +8,8 @@ Imports DevExpress.XtraGrid.Views.Grid
 Partial Public Class FrmMarbleEditor
     Inherits XtraForm
 
-    Private _catalog As New SilaMarbleCatalog
-    Private ReadOnly _cutOptions As New List(Of SilaMarbleCutWageOption)
+    Private _catalog As New VelratoMarbleCatalog
+    Private ReadOnly _cutOptions As New List(Of VelratoMarbleCutWageOption)
 
     Public Property BaseCurrencyName As String = "العملة الأساسية"
 
@@ -19,14 +19,14 @@ Partial Public Class FrmMarbleEditor
         InitializeComponent()
     End Sub
 
-    Public Sub Configure(draft As SilaMarbleGroupDraft,
-                         catalog As SilaMarbleCatalog,
+    Public Sub Configure(draft As VelratoMarbleGroupDraft,
+                         catalog As VelratoMarbleCatalog,
                          showWages As Boolean)
         Configure(draft, catalog, showWages, "")
     End Sub
 
-    Public Sub Configure(draft As SilaMarbleGroupDraft,
-                         catalog As SilaMarbleCatalog,
+    Public Sub Configure(draft As VelratoMarbleGroupDraft,
+                         catalog As VelratoMarbleCatalog,
                          showWages As Boolean,
                          itemName As String)
         If draft Is Nothing Then Throw New ArgumentNullException(NameOf(draft))
@@ -34,8 +34,8 @@ Partial Public Class FrmMarbleEditor
         ' When neither is set, the ID is 0.
         Dim lineID As Long = If(draft.MaterialLineID IsNot Nothing, CLng(draft.MaterialLineID),
                                 If(draft.DirectServiceLineID, 0L))
-        Dim lineList As New List(Of SilaMarbleEditorLine) From {
-            New SilaMarbleEditorLine With {.Draft = draft, .LineID = lineID, .RowNumber = 1, .ItemName = If(itemName, "")}}
+        Dim lineList As New List(Of VelratoMarbleEditorLine) From {
+            New VelratoMarbleEditorLine With {.Draft = draft, .LineID = lineID, .RowNumber = 1, .ItemName = If(itemName, "")}}
         ConfigureLines(lineList, lineID, catalog, showWages)
     End Sub
 
@@ -86,7 +86,7 @@ Partial Public Class FrmMarbleEditor
         ' is added and _primedDirectService stays as it was.
         If _draft.Operations.Any(Function(x) x.InvoiceLineID = _draft.DirectServiceLineID.Value) Then Return
 
-        Dim op As New SilaMarbleOperationDraft With {
+        Dim op As New VelratoMarbleOperationDraft With {
             .InvoiceLineID = _draft.DirectServiceLineID.Value,
             .ServiceItemID = service.ServiceItemID,
             .ServiceName = service.ServiceName,
@@ -132,14 +132,14 @@ Partial Public Class FrmMarbleEditor
         CalcKey(sender, e, 3)
     End Sub
 
-    Private Function EligibleRates(serviceID As Long) As List(Of SilaMarbleTechnicianRate)
+    Private Function EligibleRates(serviceID As Long) As List(Of VelratoMarbleTechnicianRate)
         Return _catalog.TechnicianRates.Where(Function(x) x.ServiceItemID = serviceID).ToList
     End Function
 
     ' Wage estimate in the base currency for the preview column and running
     ' totals; percent rates apply to the net service amount, or to the priced
     ' sales of the operation when no net amount is available.
-    Private Function PreviewWageBase(operation As SilaMarbleOperationDraft, grossDocument As Decimal) As Decimal
+    Private Function PreviewWageBase(operation As VelratoMarbleOperationDraft, grossDocument As Decimal) As Decimal
         ' Hidden wages and a non-positive exchange rate both yield a zero preview.
         If Not _showWages Then Return 0D
         If DocumentExchangeRate <= 0 Then Return 0D
@@ -160,7 +160,7 @@ Partial Public Class FrmMarbleEditor
                                                    If(IsReturnDocument, -1D, 1D)).BaseAmount
     End Function
 
-    Private Function WageRateCaption(operation As SilaMarbleOperationDraft) As String
+    Private Function WageRateCaption(operation As VelratoMarbleOperationDraft) As String
         Dim rate = SilaMarbleMath.RateText(operation.WageKind, operation.WageRate)
         If operation.WageKind = SilaMarbleRateKind.Percent Then Return rate & " من صافي المصنعية"
         Return rate & " " & BaseCurrencyName & " / " & SilaMarbleMath.UnitName(operation.WageUnit)
@@ -170,8 +170,8 @@ Partial Public Class FrmMarbleEditor
     ''' The copy keeps every OperationID, so grid rows built from the clone still map back to their
     ''' operations by ID.
     ''' </summary>
-    Private Shared Function CloneDraft(source As SilaMarbleGroupDraft) As SilaMarbleGroupDraft
-        Dim copy As New SilaMarbleGroupDraft With {
+    Private Shared Function CloneDraft(source As VelratoMarbleGroupDraft) As VelratoMarbleGroupDraft
+        Dim copy As New VelratoMarbleGroupDraft With {
             .GroupID = source.GroupID, .FatoraID = source.FatoraID, .SheetID = source.SheetID,
             .MaterialLineID = source.MaterialLineID, .DirectServiceLineID = source.DirectServiceLineID,
             .LengthCm = source.LengthCm, .WidthCm = source.WidthCm, .ThicknessCm = source.ThicknessCm, .PieceCount = source.PieceCount,
@@ -179,7 +179,7 @@ Partial Public Class FrmMarbleEditor
             .ExpectedVersion = source.ExpectedVersion, .CutWage = CloneCut(source.CutWage),
             .KeepsLineQuantity = source.KeepsLineQuantity, .SketchMarkup = source.SketchMarkup}
         For Each operation In source.Operations
-            copy.Operations.Add(New SilaMarbleOperationDraft With {
+            copy.Operations.Add(New VelratoMarbleOperationDraft With {
                 .OperationID = operation.OperationID, .InvoiceLineID = operation.InvoiceLineID,
                 .ServiceItemID = operation.ServiceItemID, .ServiceName = operation.ServiceName,
                 .SalesUnit = operation.SalesUnit, .Edges = operation.Edges,
@@ -207,7 +207,7 @@ Partial Public Class FrmMarbleEditor
         Return ValidateDraftDimensions(_draft, showError)
     End Function
 
-    Private Function ValidateDraftDimensions(draft As SilaMarbleGroupDraft, Optional showError As Boolean = False) As Boolean
+    Private Function ValidateDraftDimensions(draft As VelratoMarbleGroupDraft, Optional showError As Boolean = False) As Boolean
         Try
             ' With KeepsLineQuantity and no length or width, only the piece count is checked: a
             ' whole number from 1 to 1,000,000.
@@ -234,7 +234,7 @@ Partial Public Class FrmMarbleEditor
         Return SafeQuantityFor(_draft, unit, edges, manual)
     End Function
 
-    Private Function SafeQuantityFor(draft As SilaMarbleGroupDraft, unit As SilaMarbleUnit, edges As SilaMarbleEdges, Optional manual As Decimal? = Nothing) As Decimal
+    Private Function SafeQuantityFor(draft As VelratoMarbleGroupDraft, unit As SilaMarbleUnit, edges As SilaMarbleEdges, Optional manual As Decimal? = Nothing) As Decimal
         ' While dimensions are invalid, the manual quantity is used, or 0 if there is none, so
         ' refreshes still succeed.
         If Not ValidateDraftDimensions(draft) Then Return If(manual, 0D)
@@ -277,17 +277,17 @@ Partial Public Class FrmMarbleEditor
         Return rows
     End Function
 
-    Private Function OperationForRow(row As DataRow) As SilaMarbleOperationDraft
+    Private Function OperationForRow(row As DataRow) As VelratoMarbleOperationDraft
         If row Is Nothing OrElse row.IsNull("OperationID") Then Return Nothing
         Dim id = CType(row("OperationID"), Guid)
         Return _draft.Operations.FirstOrDefault(Function(x) x.OperationID = id)
     End Function
 
-    Private Function FocusedOperation() As SilaMarbleOperationDraft
+    Private Function FocusedOperation() As VelratoMarbleOperationDraft
         Return OperationForRow(GridViewOperations.GetFocusedDataRow)
     End Function
 
-    Private Sub UpdateRowDerived(row As DataRow, operation As SilaMarbleOperationDraft)
+    Private Sub UpdateRowDerived(row As DataRow, operation As VelratoMarbleOperationDraft)
         Dim quantity = SafeQuantity(operation.SalesUnit, operation.Edges, operation.ManualSalesQuantity)
         Dim sellingAmount = quantity * operation.SellingPrice
         row("ServiceItemID") = operation.ServiceItemID
@@ -308,7 +308,7 @@ Partial Public Class FrmMarbleEditor
         row("WageAmount") = If(_showWages, PreviewWageBase(operation, sellingAmount), 0D)
     End Sub
 
-    Private Sub FillRowFromOperation(row As DataRow, operation As SilaMarbleOperationDraft)
+    Private Sub FillRowFromOperation(row As DataRow, operation As VelratoMarbleOperationDraft)
         row("OperationID") = operation.OperationID
         UpdateRowDerived(row, operation)
     End Sub

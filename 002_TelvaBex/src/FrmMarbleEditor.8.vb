@@ -11,11 +11,11 @@ Partial Public Class FrmMarbleEditor
 #Region "Per-line state"
 
     Private NotInheritable Class LineState
-        Public ReadOnly Source As SilaMarbleEditorLine
-        Public ReadOnly Draft As SilaMarbleGroupDraft
+        Public ReadOnly Source As VelratoMarbleEditorLine
+        Public ReadOnly Draft As VelratoMarbleGroupDraft
         Public Changed As Boolean
         Public ReadOnly Key As Integer
-        Public Sub New(source As SilaMarbleEditorLine, draft As SilaMarbleGroupDraft, key As Integer)
+        Public Sub New(source As VelratoMarbleEditorLine, draft As VelratoMarbleGroupDraft, key As Integer)
             Me.Source = source
             Me.Draft = draft
             Me.Key = key
@@ -39,7 +39,7 @@ Partial Public Class FrmMarbleEditor
     ' edges are measured; the final technician's measurement matters when the
     ' technician is already chosen or is the only candidate (single-technician
     ' services are decided here without asking the user).
-    Private Function UsesEdges(operation As SilaMarbleOperationDraft) As Boolean
+    Private Function UsesEdges(operation As VelratoMarbleOperationDraft) As Boolean
         If operation.SalesUnit = SilaMarbleUnit.LinearMeter Then Return True
         If operation.TechnicianTreeID > 0 Then
             Return operation.WageKind = SilaMarbleRateKind.FromInvoice AndAlso
@@ -50,7 +50,7 @@ Partial Public Class FrmMarbleEditor
                                                                x.WageUnit = SilaMarbleUnit.LinearMeter)
     End Function
 
-    Private Function NeedsTechnicianChoice(operation As SilaMarbleOperationDraft) As Boolean
+    Private Function NeedsTechnicianChoice(operation As VelratoMarbleOperationDraft) As Boolean
         ' With zero or one eligible rate there is no technician stop, so Return moves straight
         ' past that column.
         Return operation.ServiceItemID > 0 AndAlso operation.TechnicianTreeID <= 0 AndAlso
@@ -59,7 +59,7 @@ Partial Public Class FrmMarbleEditor
 
     ' Visible non-blank entry stops in flow order; Return advances to the next
     ' stop and past the last one crosses to the next row's first stop.
-    Private Function EntryStops(operation As SilaMarbleOperationDraft) As List(Of GridColumn)
+    Private Function EntryStops(operation As VelratoMarbleOperationDraft) As List(Of GridColumn)
         Dim stops As New List(Of GridColumn)
         If colServiceName.Visible Then stops.Add(colServiceName)
         If colEdges.Visible AndAlso UsesEdges(operation) Then stops.Add(colEdges)
@@ -70,7 +70,7 @@ Partial Public Class FrmMarbleEditor
         Return stops
     End Function
 
-    Private Function NextStopColumn(operation As SilaMarbleOperationDraft, current As GridColumn) As GridColumn
+    Private Function NextStopColumn(operation As VelratoMarbleOperationDraft, current As GridColumn) As GridColumn
         Dim stops = EntryStops(operation)
         Dim index = stops.IndexOf(current)
         ' Past the last stop this returns Nothing, and GoNext then crosses to the next row.
@@ -87,7 +87,7 @@ Partial Public Class FrmMarbleEditor
         Return Nothing
     End Function
 
-    Private Sub GoNext(handle As Integer, column As GridColumn, operation As SilaMarbleOperationDraft)
+    Private Sub GoNext(handle As Integer, column As GridColumn, operation As VelratoMarbleOperationDraft)
         Dim nextColumn = NextStopColumn(operation, column)
         If nextColumn IsNot Nothing Then
             FocusCell(handle, nextColumn, True)

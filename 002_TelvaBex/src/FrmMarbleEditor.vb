@@ -130,7 +130,7 @@ Partial Public Class FrmMarbleEditor
     Private _heightPending As Boolean
 
     Private _cutConfigured As Boolean
-    Private _cutEdges As VelratoMarbleEdges
+    Private _cutEdges As SilaMarbleEdges
     ''' <summary>
     ''' Nullable, so Nothing (no manual quantity) stays distinct from an entered quantity of zero.
     ''' </summary>

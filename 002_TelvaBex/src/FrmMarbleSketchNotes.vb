@@ -20,21 +20,21 @@ Public Class FrmMarbleSketchNotes
     ''' <summary>
     ''' Each button maps to its tool, and the map is read both ways when syncing with the canvas.
     ''' </summary>
-    Private _ToolButtons As Dictionary(Of CheckButton, VelratoMarbleSketchTool)
+    Private _ToolButtons As Dictionary(Of CheckButton, SilaMarbleSketchTool)
     ''' <summary>عند True لا تظهر رسالة تأكيد تجاهل التعديلات عند الإغلاق.</summary>
     Public Property SkipDiscardConfirm As Boolean
 
     Public Sub New()
         InitializeComponent()
-        _ToolButtons = New Dictionary(Of CheckButton, VelratoMarbleSketchTool) From {
-            {BtnToolSelect, VelratoMarbleSketchTool.SelectShape},
-            {BtnToolLine, VelratoMarbleSketchTool.Line},
-            {BtnToolFree, VelratoMarbleSketchTool.FreeDraw},
-            {BtnToolDimension, VelratoMarbleSketchTool.Dimension},
-            {BtnToolText, VelratoMarbleSketchTool.Text},
-            {BtnToolRectangle, VelratoMarbleSketchTool.Rectangle},
-            {BtnToolEllipse, VelratoMarbleSketchTool.Ellipse},
-            {BtnToolCorner, VelratoMarbleSketchTool.Corner}
+        _ToolButtons = New Dictionary(Of CheckButton, SilaMarbleSketchTool) From {
+            {BtnToolSelect, SilaMarbleSketchTool.SelectShape},
+            {BtnToolLine, SilaMarbleSketchTool.Line},
+            {BtnToolFree, SilaMarbleSketchTool.FreeDraw},
+            {BtnToolDimension, SilaMarbleSketchTool.Dimension},
+            {BtnToolText, SilaMarbleSketchTool.Text},
+            {BtnToolRectangle, SilaMarbleSketchTool.Rectangle},
+            {BtnToolEllipse, SilaMarbleSketchTool.Ellipse},
+            {BtnToolCorner, SilaMarbleSketchTool.Corner}
         }
         SketchCanvas.InkColor = VelratoWorkspaceThemeHelper.WarningColor
         StatusLabel.Text = ""
@@ -71,7 +71,7 @@ Public Class FrmMarbleSketchNotes
     ''' تحميل الرسم السابق وضبط أبعاد الرسم الهندسي. يرفع ArgumentException عند الأبعاد غير الصالحة.
     ''' </summary>
     Public Sub Configure(title As String, lengthCm As Decimal, widthCm As Decimal, pieceCount As Decimal,
-                         edges As VelratoMarbleEdges, markupJson As String)
+                         edges As SilaMarbleEdges, markupJson As String)
         ' This is rejected before any state changes, so a failed call leaves the form unconfigured
         ' and Save guarded.
         If lengthCm <= 0D OrElse widthCm <= 0D Then

@@ -23,7 +23,7 @@ Public Class FrmMarbleWorkerStatement
     Public Property PrintStatement As Action(Of DataTable, Long, String, DateTime, DateTime)
     Public Property ReportError As Action(Of Exception)
     Public Property RequireCurrentAuthorization As Action
-    Private _shell As VelratoReportShellBinder
+    Private _shell As SilaReportShellBinder
     ''' <summary>
     ''' Re-checks the current user and scope before each UI operation.
     ''' </summary>
@@ -71,7 +71,7 @@ Public Class FrmMarbleWorkerStatement
     Private Sub EnsureReportShell()
         ' The shell binder is created only once per form.
         If _shell Is Nothing Then
-            _shell = New VelratoReportShellBinder(Me, ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary, ReportFilterDrawer, BtnReportFilters, BtnPinReportFilters, ReportDrawerLayout, ReportFilterLayout, BtnSearch, PanelBottom, Nothing, Nothing, Nothing, Nothing)
+            _shell = New SilaReportShellBinder(Me, ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary, ReportFilterDrawer, BtnReportFilters, BtnPinReportFilters, ReportDrawerLayout, ReportFilterLayout, BtnSearch, PanelBottom, Nothing, Nothing, Nothing, Nothing)
             _shell.CommitOnBind(GridControlStatement)
         End If
     End Sub

@@ -84,12 +84,12 @@ Partial Public Class FrmMezanAlmoraja
         Return CType(Convert.ToInt32(If(MezanType.EditValue, 0)), VelratoTrialBalanceDisplayMode)
     End Function
 
-    Private Function CaptureRequest() As VelratoTrialBalanceRequest
+    Private Function CaptureRequest() As SilaTrialBalanceRequest
         Dim projectValue = VelratoDimensionTags.ToId(ProjectID.Text)
         ' Branch filtering applies only in an active branch session, and the main branch is looked
         ' up only when a branch is chosen.
         Dim branchValue As Long = If(VelratoBranchSession.Active(), VelratoDimensionTags.ToId(BranchID.Text), 0)
-        Return New VelratoTrialBalanceRequest With {.FromDate = FromDate.DateTime.Date, .ToDate = ToDate.DateTime.Date,
+        Return New SilaTrialBalanceRequest With {.FromDate = FromDate.DateTime.Date, .ToDate = ToDate.DateTime.Date,
             .TreeID = CLng(OBJ.ToDec(TreeID.Text, Nothing)), .ParentLevel = CInt(OBJ.ToDec(TreeParentLevel.Text, Nothing)), .TreeCostID = CLng(OBJ.ToDec(TreeCostID.Text, Nothing)),
             .TreeName = TreeName.Text, .TreeCostName = TreeCostName.Text, .PermissionScope = If(_costLocked, "مركز التكلفة محدد وفق صلاحية المستخدم", ""),
             .ProjectID = projectValue, .ProjectName = ProjectName.Text.Trim(),
@@ -150,7 +150,7 @@ Partial Public Class FrmMezanAlmoraja
         Return result
     End Function
 
-    Friend Function CaptureTrialBalanceOutput(Optional useAllLoadedRows As Boolean = False) As VelratoTrialBalanceOutput
+    Friend Function CaptureTrialBalanceOutput(Optional useAllLoadedRows As Boolean = False) As SilaTrialBalanceOutput
         ' Returns Nothing when there is no result, when the result is stale or when the session
         ' has changed.
         If _snapshot Is Nothing OrElse _stale Then Return Nothing
@@ -215,7 +215,7 @@ Partial Public Class FrmMezanAlmoraja
         UpdateActionState()
     End Sub
 
-    Private Sub UpdateAnalysis(output As VelratoTrialBalanceOutput)
+    Private Sub UpdateAnalysis(output As SilaTrialBalanceOutput)
         DebitSeries.Points.Clear()
         CreditSeries.Points.Clear()
         For Each row As DataRow In VelratoTrialBalancePresentation.PairTotals(output.Totals).Rows

@@ -110,7 +110,7 @@ Partial Public Class FrmMezanAlmoraja
         SetUserHistory(0, 0, action, description & " | " & If(output Is Nothing, "", output.ScopeText))
     End Sub
 
-    Friend Sub BindTrialBalanceFixture(rows As DataTable, request As VelratoTrialBalanceRequest, Optional costLocked As Boolean = False)
+    Friend Sub BindTrialBalanceFixture(rows As DataTable, request As SilaTrialBalanceRequest, Optional costLocked As Boolean = False)
         _fixtureMode = True : _binding = True
         FromDate.EditValue = request.FromDate : ToDate.EditValue = request.ToDate
         TreeID.Text = request.TreeID.ToString : TreeName.Text = request.TreeName

@@ -154,15 +154,15 @@ Partial Public Class FrmMojmalDakhl
         End If
 
         If _reportFooterPresenter Is Nothing Then
-            _reportFooterPresenter = New SilaInventoryReportFooterPresenter(
+            _reportFooterPresenter = New VelratoInventoryReportFooterPresenter(
                 GridView1, ReportStatisticsHost)
             _reportFooterPresenter.Attach(colDocumentDate)
             ' The number format is captured once from the connection string in use when the
             ' presenter is created. The grid hook also gets a function that returns the current
             ' connection string.
             Dim formattingConnString As String = OBJ.SQLconn.ConnectionString
-            Dim profitFooterNumbers As SilaNumberFormat =
-                SilaNumberFormat.Capture(formattingConnString)
+            Dim profitFooterNumbers As VelratoNumberFormat =
+                VelratoNumberFormat.Capture(formattingConnString)
             _reportFooterPresenter.ConfigureCapturedNumbers(
                 profitFooterNumbers,
                 Function() profitFooterNumbers.UsesAccountPrecision)
@@ -272,10 +272,10 @@ Partial Public Class FrmMojmalDakhl
     End Sub
 
     ' ---- Report column choice, order and print layout ----
-    Private Function ColumnPlan() As SilaReportColumnPlan
+    Private Function ColumnPlan() As VelratoReportColumnPlan
         ' The plan is attached once and then reused.
         If _columnPlan Is Nothing Then
-            _columnPlan = SilaReportColumnPlan.Attach(
+            _columnPlan = VelratoReportColumnPlan.Attach(
                 Me, GridView1, _
                 ProfitReportLayoutVersion, _
                 AddressOf ProfitColumnOrder, _
@@ -509,10 +509,10 @@ Partial Public Class FrmMojmalDakhl
 
 #Region "Report frame and export"
 
-    Private Function BuildPrintFrame(ByVal company As SilaReportFrameCompany) _
-        As SilaReportFrameInfo
+    Private Function BuildPrintFrame(ByVal company As VelratoReportFrameCompany) _
+        As VelratoReportFrameInfo
         EnsureReportPresentation()
-        Dim frame As New SilaReportFrameInfo With {
+        Dim frame As New VelratoReportFrameInfo With {
             .Title = "تقرير أرباح الفواتير",
             .BranchId = BranchID.Text,
             .PrintedBy = Convert.ToString(UserCaption),
@@ -548,7 +548,7 @@ Partial Public Class FrmMojmalDakhl
     End Function
 
     Friend Function BuildPrintLink(
-        Optional ByVal company As SilaReportFrameCompany = Nothing) _
+        Optional ByVal company As VelratoReportFrameCompany = Nothing) _
         As PrintableComponentLink
         ' Each call builds a new printing system, so every print or export gets its own link.
         Dim ps As New DevExpress.XtraPrinting.PrintingSystem()

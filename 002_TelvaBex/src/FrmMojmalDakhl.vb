@@ -18,7 +18,7 @@ Partial Public Class FrmMojmalDakhl
     ''' interfaces declare, and each field is Nothing until assigned, so a call before
     ''' assignment throws NullReferenceException.
     ''' </summary>
-    Private _reportFilterPresentation As VelratoReportFilterPresentation
+    Private _reportFilterPresentation As SilaReportFilterPresentation
     Private _reportFooterPresenter As VelratoInventoryReportFooterPresenter
     ''' <summary>
     ''' The field is typed only as IDisposable, so Dispose is the only member reachable through
@@ -71,7 +71,7 @@ Partial Public Class FrmMojmalDakhl
     ''' middle of a reset leaves it True for good.
     ''' </summary>
     Private _resettingReportFilters As Boolean
-    Private _itemFilterController As VelratoItemFilterDimensionFilterController
+    Private _itemFilterController As SilaItemFilterDimensionFilterController
     ''' <summary>
     ''' This is a Private Const, so its value is fixed at compile time and visible only inside
     ''' this class. Changing it needs a rebuild, and no other code can see or override it.

@@ -40,7 +40,7 @@ Partial Public Class FrmOperationSchedule
     ''' When set, the form opens read-only on that one booking. Navigation is locked, and only the
     ''' reminder's own booking can be opened.
     ''' </summary>
-    Friend Property ReminderTarget As SilaReminderItem
+    Friend Property ReminderTarget As VelratoReminderItem
     ''' <summary>
     ''' True only after SilaReminderService.MarkRead succeeded for the booking being shown. It is
     ''' reset to False before each rebind and on any failure.

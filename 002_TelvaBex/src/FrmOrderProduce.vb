@@ -334,7 +334,7 @@ Partial Public Class FrmOrderProduce
         Dim request As New VelratoOrderCreateRequest() With {
             .SourceDocType = _sheetId,
             .SourceFatoraID = _fatoraId,
-            .Kind = VelratoDocumentLinkKind.Produce,
+            .Kind = SilaDocumentLinkKind.Produce,
             .TargetSheetID = _targetBook.SheetID,
             .EstelamType = CByte(Math.Max(0, EstelamTypeEditor.SelectedIndex)),
             .StoreID = _storeId

@@ -81,7 +81,7 @@ Partial Public Class FrmOrderProductionTracking
         Try
             ' 17 is the same document type used for the order books query and for opening orders.
             Dim targetSheetType As Integer = VelratoOrderDocumentFactory.TargetBookType( _
-                17, VelratoDocumentLinkKind.Produce)
+                17, SilaDocumentLinkKind.Produce)
             If targetSheetType > 0 AndAlso VelratoPermissionEvaluator.CanExecuteDocument(targetSheetType, "Create", True) Then
                 Dim orderLinkKey As String = VelratoOrderWorkflowHost.PermissionKey(targetSheetType, "fromorder")
                 ' An empty link key means the production type needs no separate from-order
@@ -398,7 +398,7 @@ Partial Public Class FrmOrderProductionTracking
         ' The print header therefore always describes the query behind the rows on screen, not
         ' whatever the editors show later.
         Dim printFilterLines As List(Of String) = CaptureFilterLines()
-        Dim trackingFilter As New VelratoOrderProductionTrackingFilter() With { _
+        Dim trackingFilter As New SilaOrderProductionTrackingFilter() With { _
             .SheetID = If(Me.BookEditor.EditValue Is Nothing OrElse IsDBNull(Me.BookEditor.EditValue), 0L, CLng(OBJ.ToDec(Me.BookEditor.EditValue, Nothing))), _
             .TreeID = _customerTreeId, _
             .ItemID = _filterItemId, _

@@ -73,7 +73,7 @@ Partial Public Class FrmOrderTracking
     Private Sub FrmOrderTracking_ValueRulesClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         ' The service's event outlives this form. Without this, later restores would call into a
         ' closed form.
-        RemoveHandler SilaScreenLayoutService.LayoutRestored, AddressOf OrderTrackingLayoutRestored
+        RemoveHandler VelratoScreenLayoutService.LayoutRestored, AddressOf OrderTrackingLayoutRestored
     End Sub
 
     Private Function QuickChips() As CheckButton()

@@ -491,7 +491,7 @@ Partial Public Class FrmOrderTracking
         ' This must run before the preview is built, or the print options from the previous print
         ' are used.
         ApplyPrintDetailOptions()
-        Dim frameInfo As New SilaReportFrameInfo() With {
+        Dim frameInfo As New VelratoReportFrameInfo() With {
             .Title = SilaGridPrint.TitleFromCaption(Text),
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

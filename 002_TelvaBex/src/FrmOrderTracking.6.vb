@@ -13,8 +13,8 @@ Partial Public Class FrmOrderTracking
         ' قواعد إخفاء القيمة على مستوى النموذج.
         ApplyOrderValueRules()
         ' بعد كل إعادة بناء لتخطيط النموذج أعد وسم الأعمدة وتطبيق قواعد القيمة.
-        RemoveHandler SilaScreenLayoutService.LayoutRestored, AddressOf OrderTrackingLayoutRestored
-        AddHandler SilaScreenLayoutService.LayoutRestored, AddressOf OrderTrackingLayoutRestored
+        RemoveHandler VelratoScreenLayoutService.LayoutRestored, AddressOf OrderTrackingLayoutRestored
+        AddHandler VelratoScreenLayoutService.LayoutRestored, AddressOf OrderTrackingLayoutRestored
         ApplySideCaptions()
         UpdateQuickChips()
         Await LoadLookupsAsync()

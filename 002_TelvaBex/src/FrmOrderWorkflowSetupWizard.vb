@@ -219,7 +219,7 @@ Partial Public Class FrmOrderWorkflowSetupWizard
             Where(Function(b As BookPlan) b.Action = BookAction.Create).ToList()
         For Each b As BookPlan In active
             If String.IsNullOrWhiteSpace(b.Name) Then Return "اكتب اسمًا لدفتر «" & b.TypeName & "»."
-            Dim bad As String = SilaDocumentNumbering.ValidatePrefix(b.Prefix)
+            Dim bad As String = VelratoDocumentNumbering.ValidatePrefix(b.Prefix)
             ' ValidatePrefix returns an empty string for an acceptable prefix and a message
             ' otherwise.
             If bad <> "" Then Return b.Name & ": " & bad

@@ -62,7 +62,7 @@ Partial Class FrmParty
     Friend WithEvents BtnArchive As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents BtnCustomerFile As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents StatusLabel As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
 
     Private Sub InitializeComponent()
         Dim resources As New System.ComponentModel.ComponentResourceManager(GetType(FrmParty))
@@ -126,7 +126,7 @@ Partial Class FrmParty
         Me.BtnDelete = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnSave = New DevExpress.XtraEditors.SimpleButton()
         Me.StatusLabel = New DevExpress.XtraEditors.LabelControl()
-        Me.SaveStatus = New VelratoSaveStatusBar()
+        Me.SaveStatus = New SilaSaveStatusBar()
         CType(Me.EditorsGroup, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.EditorsGroup.SuspendLayout()
         Me.Editors.SuspendLayout()

@@ -49,10 +49,10 @@ Partial Public Class FrmParty
         ' The context is built when the action is used, so it reflects the account linked at that
         ' moment.
         VelratoAccountQuickActions.Attach(CustomerName, CustomerTreeID,
-            Function() New VelratoAccountQuickActionContext() With {.TreeID = CLng(OBJ.ToDec(CustomerTreeID.Text, Nothing)), .TreeName = CustomerName.Text.Trim(), .Owner = Me},
+            Function() New SilaAccountQuickActionContext() With {.TreeID = CLng(OBJ.ToDec(CustomerTreeID.Text, Nothing)), .TreeName = CustomerName.Text.Trim(), .Owner = Me},
             New String() {"BarParty"})
         VelratoAccountQuickActions.Attach(SupplierName, SupplierTreeID,
-            Function() New VelratoAccountQuickActionContext() With {.TreeID = CLng(OBJ.ToDec(SupplierTreeID.Text, Nothing)), .TreeName = SupplierName.Text.Trim(), .Owner = Me},
+            Function() New SilaAccountQuickActionContext() With {.TreeID = CLng(OBJ.ToDec(SupplierTreeID.Text, Nothing)), .TreeName = SupplierName.Text.Trim(), .Owner = Me},
             New String() {"BarParty"})
     End Sub
 
@@ -565,9 +565,9 @@ Partial Public Class FrmParty
                 StatusLabel.Text = "خزّن بطاقة الأستاذ المساعد أولًا ثم أضف حسابها التحليلي."
                 Return
             End If
-            Dim existing As List(Of VelratoPartyLinkInfo) = VelratoPartyLinkService.GetLinks(Cs(), _selectedId, False)
+            Dim existing As List(Of SilaPartyLinkInfo) = VelratoPartyLinkService.GetLinks(Cs(), _selectedId, False)
             ' Control accounts that already hold one of this card's accounts are excluded.
-            Dim eligible As List(Of VelratoSubLedgerControl) = VelratoPartyLinkService.EligibleControls(Cs(), VelratoSubLedgerPickRole.General, "", "").
+            Dim eligible As List(Of SilaSubLedgerControl) = VelratoPartyLinkService.EligibleControls(Cs(), VelratoSubLedgerPickRole.General, "", "").
                 Where(Function(c) Not existing.Any(Function(l) l.ControlTreeID = c.TreeID)).ToList()
             If eligible.Count = 0 Then StatusLabel.Text = "للبطاقة حساب تحت كل حساب إجمالي مسموح." : Return
             Using picker As New FrmPartyControlPick() With {.Kind = FrmPartyControlPick.PickKind.Control, .PartyName = PartyName.Text}
@@ -685,7 +685,7 @@ Partial Public Class FrmParty
         If control Is Nothing Then
             Dim parentId = Roots(partyType).FirstOrDefault()
             If parentId <= 0 Then StatusLabel.Text = "لم يُحدَّد حساب " & If(partyType = "Customer", "العملاء", "الموردين") & " الرئيسي. حدّده من «إعدادات دليل الحسابات»." : Return
-            control = New VelratoSubLedgerControl() With {.TreeID = parentId, .PartyType = partyType, .TreeName = Convert.ToString(OBJ.GetValue("SELECT TreeName FROM TblTree WHERE TreeID=" & parentId.ToString(System.Globalization.CultureInfo.InvariantCulture), "TreeName"))}
+            control = New SilaSubLedgerControl() With {.TreeID = parentId, .PartyType = partyType, .TreeName = Convert.ToString(OBJ.GetValue("SELECT TreeName FROM TblTree WHERE TreeID=" & parentId.ToString(System.Globalization.CultureInfo.InvariantCulture), "TreeName"))}
         End If
         Dim created As Long = FrmSearchTree.CreatePartyUnder(Me, control, PartyName.Text)
         If created > 0 Then SetAccount(partyType, created)

@@ -58,7 +58,7 @@ Partial Class FrmPayrollComponentType
         Me.TxtCode = New DevExpress.XtraEditors.TextEdit()
         Me.LblCode = New DevExpress.XtraEditors.LabelControl()
         Me.PanelBottom = New DevExpress.XtraEditors.PanelControl()
-        Me.SaveStatus = New VelratoSaveStatusBar()
+        Me.SaveStatus = New SilaSaveStatusBar()
         Me.BtnRefresh = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnNew = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnDelete = New DevExpress.XtraEditors.SimpleButton()
@@ -669,7 +669,7 @@ Partial Class FrmPayrollComponentType
     Friend WithEvents PanelTop As DevExpress.XtraEditors.PanelControl
     Friend WithEvents GroupControlData As DevExpress.XtraEditors.GroupControl
     Friend WithEvents PanelBottom As DevExpress.XtraEditors.PanelControl
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
     Friend WithEvents GroupControlGrid As DevExpress.XtraEditors.GroupControl
     Friend WithEvents Grid As DevExpress.XtraGrid.GridControl
     Friend WithEvents View As DevExpress.XtraGrid.Views.Grid.GridView

@@ -47,7 +47,7 @@ Partial Class FrmPayrollEmployeeComponent
         Me.BtnDelete = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnSave = New DevExpress.XtraEditors.SimpleButton()
         Me.GroupControlGrid = New DevExpress.XtraEditors.GroupControl()
-        Me.SaveStatus = New VelratoSaveStatusBar()
+        Me.SaveStatus = New SilaSaveStatusBar()
         Me.Grid = New DevExpress.XtraGrid.GridControl()
         Me.View = New DevExpress.XtraGrid.Views.Grid.GridView()
         Me.GroupControl1 = New DevExpress.XtraEditors.GroupControl()
@@ -486,5 +486,5 @@ Partial Class FrmPayrollEmployeeComponent
     Friend WithEvents LblComponentType As DevExpress.XtraEditors.LabelControl
     Friend WithEvents LblEmployee As DevExpress.XtraEditors.LabelControl
     Friend WithEvents GroupControl1 As DevExpress.XtraEditors.GroupControl
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
 End Class

@@ -70,7 +70,7 @@ Partial Public Class FrmPayrollRun
         SilaDocumentClassificationBinding.Attach(
             Me,
             ClassificationEditor,
-            Function() New SilaDocumentClassificationIdentity("payroll",
+            Function() New VelratoDocumentClassificationIdentity("payroll",
                 If(CurrentView = ViewLines, _currentRunId, 0), 0),
             Function() "",
             Sub(stored) LoadClassificationForView(),

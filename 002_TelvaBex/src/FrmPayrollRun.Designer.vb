@@ -35,7 +35,7 @@ Partial Class FrmPayrollRun
         Me.BtnSaveDraft = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnPreview = New DevExpress.XtraEditors.SimpleButton()
         Me.SplitContainerControl1 = New DevExpress.XtraEditors.SplitContainerControl()
-        Me.SaveStatus = New VelratoSaveStatusBar()
+        Me.SaveStatus = New SilaSaveStatusBar()
         Me.GroupControlLines = New DevExpress.XtraEditors.GroupControl()
         Me.GridControlLines = New DevExpress.XtraGrid.GridControl()
         Me.GridViewLines = New DevExpress.XtraGrid.Views.Grid.GridView()

@@ -46,7 +46,7 @@ Partial Public Class FrmPayrollRun
     Friend WithEvents BtnDeleteComponent As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents GridControlComponents As DevExpress.XtraGrid.GridControl
     Friend WithEvents GridViewComponents As DevExpress.XtraGrid.Views.Grid.GridView
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
 
     ''' <summary>
     ''' Minimum widths for grid columns. Text columns get more room than numeric ones: 90 against

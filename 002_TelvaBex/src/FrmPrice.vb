@@ -111,7 +111,7 @@ Public Class FrmPrice
     End Sub
 
     Private Sub BtnPrint_Click(sender As System.Object, e As System.EventArgs) Handles BtnPrint.Click
-        Dim frameInfo = New SilaReportFrameInfo() With {
+        Dim frameInfo = New VelratoReportFrameInfo() With {
             .Title = SilaGridPrint.TitleFromCaption(Me.Text),
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

@@ -72,7 +72,7 @@ Partial Public Class FrmPriceExam
 
     End Sub
     Private Sub BtnPrint_Click(sender As Object, e As EventArgs) Handles BtnPrint.Click
-        Dim ActiveFilters As New SilaReportFrameInfo With {
+        Dim ActiveFilters As New VelratoReportFrameInfo With {
             .Title = SilaGridPrint.TitleFromCaption(Me.Text),
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

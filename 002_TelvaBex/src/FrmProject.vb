@@ -468,8 +468,8 @@ Public Class FrmProject
     End Sub
 
     ' إطار طباعة سجل المشاريع مع ذكر المرشح الفعّال
-    Private Function BuildPrintFrame() As SilaReportFrameInfo
-        Dim frame As New SilaReportFrameInfo With {
+    Private Function BuildPrintFrame() As VelratoReportFrameInfo
+        Dim frame As New VelratoReportFrameInfo With {
             .Title = "المشاريع",
             .PrintedBy = Convert.ToString(TelvaBexModule.UserCaption),
             .PrintedAt = Now}

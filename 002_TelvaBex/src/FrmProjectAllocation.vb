@@ -107,8 +107,8 @@ Partial Public Class FrmProjectAllocation
     ' Selection → assignment
     ' ------------------------------------------------------------------------
 
-    Private Function SelectedItems() As List(Of VelratoProjectAllocationItem)
-        Dim selected As New List(Of VelratoProjectAllocationItem)()
+    Private Function SelectedItems() As List(Of SilaProjectAllocationItem)
+        Dim selected As New List(Of SilaProjectAllocationItem)()
         For Each rowIndex As Integer In View.GetSelectedRows()
             ' Negative handles are not data rows and have no DataRow behind them.
             If rowIndex < 0 Then
@@ -120,7 +120,7 @@ Partial Public Class FrmProjectAllocation
             End If
             ' The hidden Kind, DocumentID and DocumentType columns must be present and non-null in
             ' the result table. Convert.ToInt64 throws on DBNull.
-            selected.Add(New VelratoProjectAllocationItem() With {
+            selected.Add(New SilaProjectAllocationItem() With {
                 .Kind = Convert.ToString(row("Kind"), System.Globalization.CultureInfo.InvariantCulture),
                 .DocumentID = Convert.ToInt64(row("DocumentID"), System.Globalization.CultureInfo.InvariantCulture),
                 .DocumentType = Convert.ToInt64(row("DocumentType"), System.Globalization.CultureInfo.InvariantCulture)
@@ -154,7 +154,7 @@ Partial Public Class FrmProjectAllocation
     End Sub
 
     Private Sub ApplyProject(projectId As Long, question As String)
-        Dim items As List(Of VelratoProjectAllocationItem) = SelectedItems()
+        Dim items As List(Of SilaProjectAllocationItem) = SelectedItems()
         If items.Count = 0 Then
             StatusLabel.Text = "حدد مستندًا واحدًا على الأقل بالمربع في أول السطر."
             Return

@@ -164,13 +164,13 @@ Public Class FrmProjectHaraka
         End Try
     End Sub
 
-    Private _shell As VelratoReportShellBinder
+    Private _shell As SilaReportShellBinder
 
     Private Sub EnsureReportShell()
         ' Load, key handling and printing all call this. ProcessCmdKey can fire before Load, so
         ' whichever comes first creates the shell, and it is created only once.
         If _shell IsNot Nothing Then Return
-        _shell = New VelratoReportShellBinder(Me, ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary, ReportFilterDrawer, BtnReportFilters, BtnPinReportFilters, ReportDrawerLayout, ReportFilterLayout, BtnSearch, CommandPanel, Nothing, Nothing, Nothing, Nothing)
+        _shell = New SilaReportShellBinder(Me, ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary, ReportFilterDrawer, BtnReportFilters, BtnPinReportFilters, ReportDrawerLayout, ReportFilterLayout, BtnSearch, CommandPanel, Nothing, Nothing, Nothing, Nothing)
         _shell.CommitOnBind(Grid)
     End Sub
 

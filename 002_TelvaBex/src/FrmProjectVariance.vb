@@ -223,7 +223,7 @@ Partial Public Class FrmProjectVariance
                " سطر قيد غير مرحّل على هذا المشروع؛ رحّلها أو فعّل «شمول القيود غير المرحّلة» في الفلاتر."
     End Function
 
-    Private Shared Function ToTable(rows As IEnumerable(Of SilaProjectItemVariance)) As DataTable
+    Private Shared Function ToTable(rows As IEnumerable(Of VelratoProjectItemVariance)) As DataTable
         Dim table As New DataTable("ProjectVariance")
         table.Columns.Add("ProjectItemID", GetType(Long))
         table.Columns.Add("ItemNo", GetType(String))
@@ -323,10 +323,10 @@ Partial Public Class FrmProjectVariance
         End Try
     End Sub
 
-    Private Function BuildPrintFrame() As SilaReportFrameInfo
+    Private Function BuildPrintFrame() As VelratoReportFrameInfo
         EnsureReportShell()
 
-        Dim frame As New SilaReportFrameInfo With {
+        Dim frame As New VelratoReportFrameInfo With {
             .Title = "انحرافات بنود المشروع",
             .BranchId = BranchID.Text,
             .PrintedBy = Convert.ToString(TelvaBexModule.UserCaption),

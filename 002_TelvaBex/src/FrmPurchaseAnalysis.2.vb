@@ -86,8 +86,8 @@ Partial Public Class FrmPurchaseAnalysis
         Return Nothing
     End Function
 
-    Private Function BuildFilter() As SilaPurchaseAnalysisFilter
-        Return New SilaPurchaseAnalysisFilter With {
+    Private Function BuildFilter() As VelratoPurchaseAnalysisFilter
+        Return New VelratoPurchaseAnalysisFilter With {
             .Dimension = SelectedDimension(),
             .FromDate = PeriodFrom(),
             .ToDate = PeriodTo(),
@@ -184,10 +184,10 @@ Partial Public Class FrmPurchaseAnalysis
     End Sub
 
     ''' <summary>رأس ذكي للطباعة يذكر بُعد التحليل ونطاق الفترة والفلاتر الفعلية.</summary>
-    Private Function BuildPrintFrame() As SilaReportFrameInfo
+    Private Function BuildPrintFrame() As VelratoReportFrameInfo
         EnsureReportShell()
         ' The title follows _shownDimension, not the editor's current selection.
-        Dim frame As New SilaReportFrameInfo With {
+        Dim frame As New VelratoReportFrameInfo With {
             .Title = "تحليل المشتريات حسب " & SilaPurchaseAnalysisService.DimensionCaption(_shownDimension),
             .BranchId = BranchID.Text,
             .PrintedBy = Convert.ToString(TelvaBexModule.UserCaption),

@@ -21,7 +21,7 @@ Partial Public Class FrmPurchaseAnalysis
     Friend WithEvents ReportLayoutProjectName As DevExpress.XtraLayout.LayoutControlItem
     Friend WithEvents ReportLayoutIncludeReturns As DevExpress.XtraLayout.LayoutControlItem
 
-    Private _shell As VelratoReportShellBinder
+    Private _shell As SilaReportShellBinder
     Private _loading As Boolean
     Private _version As Integer
 

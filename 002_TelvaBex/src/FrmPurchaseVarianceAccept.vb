@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 
 Public Class FrmPurchaseVarianceAccept
 
-    Private ReadOnly _lines As List(Of SilaPurchaseVarianceLine)
+    Private ReadOnly _lines As List(Of VelratoPurchaseVarianceLine)
     Private ReadOnly _tolerance As Decimal
     Private ReadOnly _mode As Mode
     Private ReadOnly _awaiting As Boolean
@@ -22,11 +22,11 @@ Public Class FrmPurchaseVarianceAccept
         End Get
     End Property
 
-    Public Sub New(ByVal lines As List(Of SilaPurchaseVarianceLine), ByVal tolerancePercent As Decimal,
+    Public Sub New(ByVal lines As List(Of VelratoPurchaseVarianceLine), ByVal tolerancePercent As Decimal,
                    ByVal mode As Mode, ByVal awaiting As Boolean)
         InitializeComponent()
         ' A null list is treated as empty, so the grid opens with no rows instead of failing.
-        _lines = If(lines, New List(Of SilaPurchaseVarianceLine))
+        _lines = If(lines, New List(Of VelratoPurchaseVarianceLine))
         _tolerance = tolerancePercent
         _mode = mode
         _awaiting = awaiting

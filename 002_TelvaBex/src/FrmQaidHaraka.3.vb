@@ -33,11 +33,11 @@ Partial Public Class FrmQaidHaraka
         End Try
     End Sub
 
-    Private Function ColumnPlan() As SilaReportColumnPlan
+    Private Function ColumnPlan() As VelratoReportColumnPlan
         ' The plan is attached once and reused by Load and printing. The four callbacks give it
         ' the column order, the defaults for older saved layouts, the visibility rules and the
         ' print widths.
-        If _columnPlan Is Nothing Then _columnPlan = SilaReportColumnPlan.Attach(Me, GridView1, DailyMovementLayoutVersion, AddressOf DailyMovementColumnOrder, AddressOf DailyMovementDefaultsForOldLayout, AddressOf EnforceDailyMovementColumnRules, AddressOf DailyMovementPrintWeight)
+        If _columnPlan Is Nothing Then _columnPlan = VelratoReportColumnPlan.Attach(Me, GridView1, DailyMovementLayoutVersion, AddressOf DailyMovementColumnOrder, AddressOf DailyMovementDefaultsForOldLayout, AddressOf EnforceDailyMovementColumnRules, AddressOf DailyMovementPrintWeight)
         Return _columnPlan
     End Function
 
@@ -163,9 +163,9 @@ Partial Public Class FrmQaidHaraka
     End Sub
 
 
-    Private Function BuildPrintFrame(company As SilaReportFrameCompany) As SilaReportFrameInfo
+    Private Function BuildPrintFrame(company As VelratoReportFrameCompany) As VelratoReportFrameInfo
         EnsureReportShell()
-        Dim frame As New SilaReportFrameInfo With _
+        Dim frame As New VelratoReportFrameInfo With _
         {
             .Title = If(String.IsNullOrWhiteSpace(WorkspaceReportTitle), "تقرير حركة القيود اليومية", WorkspaceReportTitle.Trim()),
             .BranchId = BranchID.Text,
@@ -179,7 +179,7 @@ Partial Public Class FrmQaidHaraka
         Return frame
     End Function
 
-    Friend Function BuildPrintLink(Optional company As SilaReportFrameCompany = Nothing) As DevExpress.XtraPrinting.PrintableComponentLink
+    Friend Function BuildPrintLink(Optional company As VelratoReportFrameCompany = Nothing) As DevExpress.XtraPrinting.PrintableComponentLink
         Dim ps As New DevExpress.XtraPrinting.PrintingSystem
         Dim printableComponentLink1 As New DevExpress.XtraPrinting.PrintableComponentLink(ps)
         ps.Links.Add(printableComponentLink1)

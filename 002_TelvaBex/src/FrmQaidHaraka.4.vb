@@ -64,7 +64,7 @@ Partial Public Class FrmQaidHaraka
                 ElseIf FormType_Number = 25 Then
                     ' Type 25 takes its right from the session rights object, not from a UserDr
                     ' column.
-                    Chk = If(VelratoFinancialTxnRights.FromCurrentSession().Access, 1, 0)
+                    Chk = If(SilaFinancialTxnRights.FromCurrentSession().Access, 1, 0)
                 End If
                 ' The sheet check runs only after the per-type right passed. The sheet must be
                 ' undeleted, match both the document type and the sheet ID, and belong to the

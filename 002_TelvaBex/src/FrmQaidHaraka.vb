@@ -88,7 +88,7 @@ Partial Public Class FrmQaidHaraka
     ''' The value is used as it stands and is not derived from anything here.
     ''' </summary>
     Private Const DailyMovementLayoutVersion As String = "S-C1487"
-    Private _columnPlan As SilaReportColumnPlan
+    Private _columnPlan As VelratoReportColumnPlan
 
     ''' <summary>
     ''' InitializeComponent must run before any control field is touched. Until then, every

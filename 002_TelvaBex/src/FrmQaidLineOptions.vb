@@ -8,7 +8,7 @@ Imports DevExpress.XtraEditors.Controls
 Partial Public Class FrmQaidLineOptions
 
     ''' <summary>السطر المطلوب تحريره (مرجعه، تُكتب فيه الخيارات فقط عند الحفظ).</summary>
-    Friend Property Line As SilaQaidLineDraft
+    Friend Property Line As VelratoQaidLineDraft
     ''' <summary>إمكانية التعديل.</summary>
     Public Property CanEditLine As Boolean
     ''' <summary>هل مركز التكلفة مسموح.</summary>

@@ -43,7 +43,7 @@ Partial Public Class FrmQaidMaly
         QaidGridLastSavedIDNumber = 0
         Dim pendingSaveReloadCode = QaidPendingSaveReloadCode()
         If pendingSaveReloadCode <> "" Then
-            XtraMessageBox.Show(SilaQaidSaveFeedback.MessageFor(SilaQaidLineSaveResult.Failure("",
+            XtraMessageBox.Show(SilaQaidSaveFeedback.MessageFor(VelratoQaidLineSaveResult.Failure("",
                 "",
                 pendingSaveReloadCode)), "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
 
@@ -145,7 +145,7 @@ Partial Public Class FrmQaidMaly
                     "KNOWN_COMMIT_RELOAD")
                 XtraMessageBox.Show(
                     SilaQaidSaveFeedback.MessageFor(
-                        SilaQaidLineSaveResult.Failure("", "", "KNOWN_COMMIT_RELOAD")),
+                        VelratoQaidLineSaveResult.Failure("", "", "KNOWN_COMMIT_RELOAD")),
                     "رسـالة",
                     MessageBoxButtons.OK,
                     MessageBoxIcon.Warning)
@@ -171,7 +171,7 @@ Partial Public Class FrmQaidMaly
                 ' by QaidID and excluding this voucher. It is not the highest DocumentNo.
                 Dim sQry As String = "SELECT TOP(1) DocumentNo FROM TblQaidNo a WHERE QaidID<>" & OBJ.ToDec(QaidID.Text, Nothing) &
                     "  AND DocumentType=" & DocumentType_Sheet & " ORDER BY QaidID DESC"
-                DocumentNo.Text = SilaDocumentNumbering.NextOrClassic(
+                DocumentNo.Text = VelratoDocumentNumbering.NextOrClassic(
                     OBJ.ToDec(DocumentType_Sheet, Nothing),
                     GetNextSerial(OBJ.GetValue(sQry, "DocumentNo")),
                     Nothing)

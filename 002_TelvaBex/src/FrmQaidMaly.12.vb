@@ -125,7 +125,7 @@ Partial Public Class FrmQaidMaly
         End If
 
         Me.Name = LblTitel.Text : Sheet_DR = Sheet.Rows(0)
-        SilaDocumentNumbering.ApplyNumberEditor(DocumentNo, Sheet_DR)
+        VelratoDocumentNumbering.ApplyNumberEditor(DocumentNo, Sheet_DR)
         _sheetBranchId = If(Sheet.Columns.Contains("BranchID"), SilaDimensionTags.ToId(Sheet_DR("BranchID")), 0L)
         SilaBranchBookNotice.ShowOnce(Me, CLng(DocumentType_Sheet), _sheetBranchId, SaveStatus, Nothing)
         Sheet_QaidCurrID = OBJ.ToDec(Sheet_DR("QaidCurrID"), Nothing)

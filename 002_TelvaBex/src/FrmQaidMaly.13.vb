@@ -178,7 +178,7 @@ Partial Public Class FrmQaidMaly
             Function() CLng(DocumentType_Sheet),
             Function() CLng(OBJ.ToDec(QaidMalyID.Text, Nothing)),
             Function() LblTitel.Text,
-            VelratoDocumentHistoryStamps.Journal,
+            SilaDocumentHistoryStamps.Journal,
             QaidMalyID)
     End Sub
 
@@ -314,7 +314,7 @@ contin:
         Dim deleteErrorCode As String = ""
         Dim deleteApplied As Boolean
         Try
-            Dim commandService As New VelratoQaidDocumentCommandService(VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing))
+            Dim commandService As New SilaQaidDocumentCommandService(VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing))
             deleteApplied = commandService.TrySoftDelete(OBJ.ToDec(QaidID.Text, Nothing), deleteErrorCode)
         Catch
             deleteErrorCode = "DELETE_SERVICE_INIT_FAILED"

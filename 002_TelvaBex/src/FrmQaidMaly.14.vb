@@ -199,11 +199,11 @@ Partial Public Class FrmQaidMaly
         SaveStatus.ReportNew()
     End Sub
 
-    Private Function BuildQaidPrintFrame(ByVal titlePrefix As String, ByVal debitText As String, ByVal creditText As String) As SilaReportFrameInfo
+    Private Function BuildQaidPrintFrame(ByVal titlePrefix As String, ByVal debitText As String, ByVal creditText As String) As VelratoReportFrameInfo
         ' An automatic entry has a QaidID but no sequence number. It gets a fixed title and no
         ' document-number line.
         Dim isAutoQaid = OBJ.ToDec(QaidMalyID.Text) = 0 AndAlso OBJ.ToDec(QaidID.Text) <> 0
-        Dim frame = New SilaReportFrameInfo() With {
+        Dim frame = New VelratoReportFrameInfo() With {
             .Title = If(isAutoQaid, "قيد آلي", titlePrefix & QaidMalyID.Text),
             .Kind = SilaReportFrameKind.Document,
             .BranchId = _sheetBranchId,

@@ -30,7 +30,7 @@ Partial Public Class FrmQaidMaly
             ' base for the next serial. This only runs when the screen has no number, so a typed
             ' number is kept.
             Dim mx As String = "SELECT TOP(1) DocumentNo FROM TblQaidNo a WHERE QaidID<>" & OBJ.ToDec(QaidID.Text) & "  AND DocumentType=" & DocumentType_Sheet & " ORDER BY QaidID DESC"
-            DocumentNo.Text = SilaDocumentNumbering.NextOrClassic(OBJ.ToDec(DocumentType_Sheet), GetNextSerial(OBJ.GetValue(mx, "DocumentNo")))
+            DocumentNo.Text = VelratoDocumentNumbering.NextOrClassic(OBJ.ToDec(DocumentType_Sheet), GetNextSerial(OBJ.GetValue(mx, "DocumentNo")))
         End If
 
         ' The work order is marked done before any entry row is written, so a later failure leaves

@@ -61,7 +61,7 @@ Partial Public Class FrmQaidMaly
     ''' </summary>
     Private Sub CaptureQaidReportTotalTexts(ByRef debitText As String, ByRef creditText As String)
         If String.IsNullOrWhiteSpace(_qaidPrintNumberSource) OrElse OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing OrElse Not _qaidPrintRawDebit.HasValue OrElse Not _qaidPrintRawCredit.HasValue Then Throw New InvalidOperationException("QaidNumberFooterContextMissing")
-        Dim snapshot As SilaNumberFormat.Snapshot = SilaNumberFormat.Capture(_qaidPrintNumberSource)
+        Dim snapshot As VelratoNumberFormat.Snapshot = VelratoNumberFormat.Capture(_qaidPrintNumberSource)
         If Not snapshot.IsReadable OrElse Not snapshot.BelongsTo(OBJ.SQLconn.ConnectionString) Then Throw New InvalidOperationException("QaidNumberFooterSourceChanged")
         ' Falls back to the on-screen SumMa and SumDa text when the hook supplies no formatted
         ' text.

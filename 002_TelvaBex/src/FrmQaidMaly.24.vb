@@ -222,13 +222,13 @@ Partial Public Class FrmQaidMaly
         _qaidRevaluationBalances = BalDt.Copy()
         Dim rvValidation As VelratoQaidLineValidationContext = QaidQuickValidationContext()
         rvValidation.CanEdit = True
-        Dim rvRequest As VelratoQaidFirstLineCommitRequest = QaidQuickBuildFirstLineRequest(New VelratoQaidLineDraft(), rvValidation)
+        Dim rvRequest As SilaQaidFirstLineCommitRequest = QaidQuickBuildFirstLineRequest(New VelratoQaidLineDraft(), rvValidation)
         rvRequest.ReservedDocumentID = 0&
         rvRequest.SaveDate = Now.Date
         rvRequest.SaveTime = Now.TimeOfDay
 
         Dim revaluationSource$ = OBJ.SQLconn.ConnectionString
-        Dim revaluationResult As VelratoQaidBatchCommitResult = New VelratoQaidFirstLineCommitService(revaluationSource).RevalueManual(
+        Dim revaluationResult As SilaQaidBatchCommitResult = New SilaQaidFirstLineCommitService(revaluationSource).RevalueManual(
             rvRequest,
             _qaidRevaluationBalances,
             _qaidRevaluationRates,

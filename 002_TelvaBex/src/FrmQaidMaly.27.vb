@@ -262,7 +262,7 @@ Partial Public Class FrmQaidMaly
         ' Unsaved or negative IDs map to 0. Documents linked to a source document show that their
         ' level follows the source.
         SilaDocumentClassificationBinding.Attach(Me, ClassificationEditor,
-            Function() New SilaDocumentClassificationIdentity(
+            Function() New VelratoDocumentClassificationIdentity(
                 "journal", Math.Max(0L, CLng(OBJ.ToDec(QaidID.Text))), 0),
             Function() If(QaidIsSourceLinkedDocument() AndAlso OBJ.ToDec(QaidID.Text) > 0,
                 "الدرجة تتبع المستند الأصلي.", ""),

@@ -96,7 +96,7 @@ Partial Public Class FrmQaidMaly
         If Not QaidQuickGridEnabled OrElse _qaidQuickBook Is Nothing OrElse
            Not _qaidQuickBook.OrderDirty Then Return True
 
-        Dim result As SilaQaidLineSaveResult = Nothing
+        Dim result As VelratoQaidLineSaveResult = Nothing
         Dim sqlWriteStarted = False
         Dim stateStarted = False
         Try
@@ -105,7 +105,7 @@ Partial Public Class FrmQaidMaly
                 _qaidQuickBook.StartedDrafts.Count <= 0 AndAlso
                 Not _qaidQuickBook.PersistedLines.Any(Function(line) line.IsDirty OrElse line.RequiresReconcile)
             If Not canSave Then
-                result = SilaQaidLineSaveResult.Failure("", "", "LINE_ORDER_UNSAVED_LINES")
+                result = VelratoQaidLineSaveResult.Failure("", "", "LINE_ORDER_UNSAVED_LINES")
                 Return False
             End If
 
@@ -119,7 +119,7 @@ Partial Public Class FrmQaidMaly
             Dim header As SilaJournalHeaderEdit = Nothing
             Dim headerError = ""
             If Not QaidTryCapturePendingHeader(header, headerError) Then
-                result = SilaQaidLineSaveResult.Failure("", "", headerError)
+                result = VelratoQaidLineSaveResult.Failure("", "", headerError)
                 Return False
             End If
 
@@ -148,7 +148,7 @@ Partial Public Class FrmQaidMaly
         Catch ex As Exception
             SilaFailureDiagnostics.Capture(ex, "FrmQaidMaly.SaveLineOrder", "", Nothing)
             If sqlWriteStarted Then _qaidKnownSaveNeedsReload = True
-            result = SilaQaidLineSaveResult.Failure("", "", If(sqlWriteStarted,
+            result = VelratoQaidLineSaveResult.Failure("", "", If(sqlWriteStarted,
                                                                "COMMIT_OUTCOME_UNKNOWN",
                                                                "LINE_ORDER_FAILED"))
             Return False

@@ -21,7 +21,7 @@ Partial Public Class FrmQaidMaly
             Case "GarmetraAmalName"
                 Return GarmetraAmalName.Enabled AndAlso Not GarmetraAmalName.ReadOnly
             Case "GarmetraAmalHarakaType"
-                Dim curLine As SilaQaidLineDraft = QaidQuickCurrentLine()
+                Dim curLine As VelratoQaidLineDraft = QaidQuickCurrentLine()
                 ' The movement type is editable only once the focused line has an GarmetraAmal chosen,
                 ' or when no line is focused.
                 Return GarmetraAmalName.Enabled AndAlso Not GarmetraAmalName.ReadOnly _
@@ -31,7 +31,7 @@ Partial Public Class FrmQaidMaly
         End Select
     End Function
 
-    Private Function QaidQuickValidationContext() As SilaQaidLineValidationContext
+    Private Function QaidQuickValidationContext() As VelratoQaidLineValidationContext
         Dim costCenterRequired As Boolean
         Try
             ' A cost center is required only when EnterTreeCost is 1 and the user cannot change
@@ -48,7 +48,7 @@ Partial Public Class FrmQaidMaly
         End Try
 
         Dim projectReq As Boolean = SilaProjectSettings.IsRequiredCached()
-        Return New SilaQaidLineValidationContext With {
+        Return New VelratoQaidLineValidationContext With {
             .DefaultCurrencyID = QaidQuickDefaultCurrencyID(),
             .DefaultCurrencyName = QaidQuickDefaultCurrencyName(),
             .RequireCostCenter = costCenterRequired,
@@ -71,10 +71,10 @@ Partial Public Class FrmQaidMaly
         Return CurrencyNameCached(currencyID)
     End Function
 
-    Private Function QaidQuickEnsureEntryDraft() As SilaQaidLineDraft
+    Private Function QaidQuickEnsureEntryDraft() As VelratoQaidLineDraft
         If _qaidQuickBook Is Nothing Then _qaidQuickBook = New SilaQaidLineBook
 
-        Dim draft As SilaQaidLineDraft = _qaidQuickBook.EnsureEntryDraft(QaidQuickDefaultCurrencyID(), QaidQuickDefaultCurrencyName())
+        Dim draft As VelratoQaidLineDraft = _qaidQuickBook.EnsureEntryDraft(QaidQuickDefaultCurrencyID(), QaidQuickDefaultCurrencyName())
         QaidQuickPopulateDocumentFields(draft)
         If draft.CurrID > 0 AndAlso draft.CurrSarf > 0 AndAlso draft.CurrName.Trim <> "" Then
             draft.CurrName = QaidQuickCurrencyDisplay(draft.CurrName, draft.CurrSarf)
@@ -100,7 +100,7 @@ Partial Public Class FrmQaidMaly
         Return draft
     End Function
 
-    Private Sub QaidQuickPopulateDocumentFields(ByVal line As SilaQaidLineDraft)
+    Private Sub QaidQuickPopulateDocumentFields(ByVal line As VelratoQaidLineDraft)
         If line Is Nothing Then Return
 
         Dim currentQaidID As Long = CLng(OBJ.ToDec(QaidID.Text, Nothing))
@@ -158,7 +158,7 @@ Partial Public Class FrmQaidMaly
 
     Private Sub QaidQuickPublishLoaded(ByVal requestVersion As Integer,
                                        ByVal requestedQaidID As Long,
-                                       ByVal loaded As List(Of SilaQaidLineDraft),
+                                       ByVal loaded As List(Of VelratoQaidLineDraft),
                                        ByVal focusedRowIDNumber As Integer,
                                        ByVal ensureFocusedRowVisible As Boolean)
         ' A newer load or reset has bumped the version, so this result is stale and is dropped
@@ -176,7 +176,7 @@ Partial Public Class FrmQaidMaly
         _qaidQuickLoadFailed = False
         QaidQuickApplyModeLayout()
         Dim documentID As Long = If(requestedQaidID > 0, QaidLoadedDocumentID(), CLng(OBJ.ToDec(QaidMalyID.Text, Nothing)))
-        For Each line As SilaQaidLineDraft In loaded
+        For Each line As VelratoQaidLineDraft In loaded
             line.QaidMalyID = documentID
             QaidQuickApplyLoadedCurrencyDefaults(line)
             If line.CurrName.Trim <> "" Then line.CurrName = QaidQuickCurrencyDisplay(line.CurrName, line.CurrSarf)
@@ -186,7 +186,7 @@ Partial Public Class FrmQaidMaly
         Dim canEdit As Boolean = QaidQuickCanEdit()
         _qaidQuickBook.LoadPersisted(loaded, QaidQuickDefaultCurrencyID(), QaidQuickDefaultCurrencyName(), canEdit)
         _qaidOrderDiscardApproved = False
-        Dim draft As SilaQaidLineDraft = Nothing
+        Dim draft As VelratoQaidLineDraft = Nothing
         If canEdit Then draft = QaidQuickEnsureEntryDraft()
         GridControl1.DataSource = _qaidQuickBook.Lines
         QaidQuickRefreshTotals()
@@ -195,7 +195,7 @@ Partial Public Class FrmQaidMaly
         ' This restores focus to the requested saved row. Otherwise, for an existing journal, it
         ' opens the entry draft for typing.
         If focusedRowIDNumber > 0 Then
-            Dim focusedLine As SilaQaidLineDraft = _qaidQuickBook.FindByIDNumber(focusedRowIDNumber)
+            Dim focusedLine As VelratoQaidLineDraft = _qaidQuickBook.FindByIDNumber(focusedRowIDNumber)
             If focusedLine IsNot Nothing Then QaidQuickFocusLine(focusedLine, colNote, False)
         ElseIf requestedQaidID > 0 AndAlso canEdit AndAlso draft IsNot Nothing Then
             QaidQuickFocusLine(draft, QaidQuickFirstEditableColumn(), True)
@@ -215,11 +215,11 @@ Partial Public Class FrmQaidMaly
         Interlocked.Increment(_qaidQuickLoadVersion)
 
         Dim currentQaidID As Long = CLng(OBJ.ToDec(QaidID.Text, Nothing))
-        Dim loaded As List(Of SilaQaidLineDraft)
+        Dim loaded As List(Of VelratoQaidLineDraft)
         Try
             ' One retry is made after a failed load. If the retry also fails, the grid is left as
             ' it was and the failure is shown.
-            loaded = If(currentQaidID > 0, _qaidQuickWriter.LoadLines(currentQaidID), New List(Of SilaQaidLineDraft))
+            loaded = If(currentQaidID > 0, _qaidQuickWriter.LoadLines(currentQaidID), New List(Of VelratoQaidLineDraft))
         Catch ex As Exception
             SilaQaidWorkflowDiagnostics.Write("LOAD_RETRY", currentQaidID, "FIRST_FAILED")
             Try
@@ -235,7 +235,7 @@ Partial Public Class FrmQaidMaly
         QaidQuickApplyModeLayout()
 
         Dim documentID As Long = If(currentQaidID > 0, QaidLoadedDocumentID(), CLng(OBJ.ToDec(QaidMalyID.Text, Nothing)))
-        For Each line As SilaQaidLineDraft In loaded
+        For Each line As VelratoQaidLineDraft In loaded
             line.QaidMalyID = documentID
             QaidQuickApplyLoadedCurrencyDefaults(line)
             If line.CurrName.Trim <> "" Then line.CurrName = QaidQuickCurrencyDisplay(line.CurrName, line.CurrSarf)
@@ -250,7 +250,7 @@ Partial Public Class FrmQaidMaly
         QaidAcknowledgeCopyPublication()
     End Sub
 
-    Private Sub QaidQuickApplyLoadedCurrencyDefaults(ByVal line As SilaQaidLineDraft)
+    Private Sub QaidQuickApplyLoadedCurrencyDefaults(ByVal line As VelratoQaidLineDraft)
         If line Is Nothing Then Return
 
         If line.CurrID <= 0 Then
@@ -276,21 +276,21 @@ Partial Public Class FrmQaidMaly
         Return shortName & " - " & OBJ.ToDec(rate, "n4")
     End Function
 
-    Private Function QaidQuickCurrentLine() As SilaQaidLineDraft
-        Return TryCast(GridView1.GetFocusedRow, SilaQaidLineDraft)
+    Private Function QaidQuickCurrentLine() As VelratoQaidLineDraft
+        Return TryCast(GridView1.GetFocusedRow, VelratoQaidLineDraft)
     End Function
 
     Private Function QaidQuickFindRowHandle(ByVal clientKey As Guid) As Integer
         ' Only rows that pass the current filter are searched. The result is -1 when the line is
         ' filtered out or absent.
         For rowHandle As Integer = 0 To GridView1.DataRowCount - 1
-            Dim line As SilaQaidLineDraft = TryCast(GridView1.GetRow(rowHandle), SilaQaidLineDraft)
+            Dim line As VelratoQaidLineDraft = TryCast(GridView1.GetRow(rowHandle), VelratoQaidLineDraft)
             If line IsNot Nothing AndAlso line.ClientKey = clientKey Then Return rowHandle
         Next
         Return -1
     End Function
 
-    Private Sub QaidQuickFocusLine(ByVal line As SilaQaidLineDraft,
+    Private Sub QaidQuickFocusLine(ByVal line As VelratoQaidLineDraft,
                                    ByVal column As DevExpress.XtraGrid.Columns.GridColumn,
                                    ByVal showEditor As Boolean)
         If line Is Nothing OrElse column Is Nothing OrElse IsDisposed OrElse Disposing Then Return
@@ -303,7 +303,7 @@ Partial Public Class FrmQaidMaly
                                           ' The grid may be rebound before the queued call runs,
                                           ' so the line and its row handle are looked up again by
                                           ' ClientKey.
-                                          Dim freshLine As SilaQaidLineDraft = _qaidQuickBook.LineByClientKey(clientKey)
+                                          Dim freshLine As VelratoQaidLineDraft = _qaidQuickBook.LineByClientKey(clientKey)
                                           If freshLine Is Nothing Then Return
 
                                           Dim handle As Integer = QaidQuickFindRowHandle(freshLine.ClientKey)
@@ -319,7 +319,7 @@ Partial Public Class FrmQaidMaly
         Dim requestVersion As Integer = Interlocked.Increment(_qaidQuickFocusVersion)
         BeginInvoke(New MethodInvoker(Sub()
                                           If requestVersion <> _qaidQuickFocusVersion Then Return
-                                          Dim draft As SilaQaidLineDraft = _qaidQuickBook.NewEntryDraft
+                                          Dim draft As VelratoQaidLineDraft = _qaidQuickBook.NewEntryDraft
                                           If draft Is Nothing Then Return
                                           Dim handle As Integer = QaidQuickFindRowHandle(draft.ClientKey)
                                           If handle < 0 Then Return
@@ -335,7 +335,7 @@ Partial Public Class FrmQaidMaly
         ' succeeds.
         GridView1.ClearFindFilter()
 
-        Dim draft As SilaQaidLineDraft = QaidQuickEnsureEntryDraft()
+        Dim draft As VelratoQaidLineDraft = QaidQuickEnsureEntryDraft()
         QaidQuickFocusLine(draft, QaidQuickFirstEditableColumn(), True)
     End Sub
 
@@ -352,21 +352,21 @@ Partial Public Class FrmQaidMaly
         QaidQuickFocusQaidNote()
     End Sub
 
-    Private Function QaidQuickSaveLine(ByVal line As SilaQaidLineDraft,
+    Private Function QaidQuickSaveLine(ByVal line As VelratoQaidLineDraft,
                                        ByVal showMessage As Boolean,
-                                       Optional ByVal manageState As Boolean = True) As SilaQaidLineSaveResult
-        If line Is Nothing Then Return SilaQaidLineSaveResult.EmptyResult()
+                                       Optional ByVal manageState As Boolean = True) As VelratoQaidLineSaveResult
+        If line Is Nothing Then Return VelratoQaidLineSaveResult.EmptyResult()
 
         ' Saves are refused while a reload is pending after an earlier save.
         Dim pendingCode As String = QaidPendingSaveReloadCode()
         If pendingCode <> "" Then
-            Dim blocked As SilaQaidLineSaveResult = SilaQaidLineSaveResult.Failure("", "", pendingCode)
+            Dim blocked As VelratoQaidLineSaveResult = VelratoQaidLineSaveResult.Failure("", "", pendingCode)
             If showMessage Then QaidQuickShowValidation(blocked)
             Return blocked
         End If
 
         If line.RequiresReconcile Then
-            Dim unknown As SilaQaidLineSaveResult = SilaQaidLineSaveResult.Failure("", "", "COMMIT_OUTCOME_UNKNOWN")
+            Dim unknown As VelratoQaidLineSaveResult = VelratoQaidLineSaveResult.Failure("", "", "COMMIT_OUTCOME_UNKNOWN")
             If showMessage Then QaidQuickShowValidation(unknown)
             Return unknown
         End If
@@ -376,55 +376,55 @@ Partial Public Class FrmQaidMaly
             ' triggered while the modal is up are refused as BUSY.
             If _qaidQuickShowingValidation OrElse
                (_qaidQuickState.State <> SilaQaidEntryState.Idle AndAlso _qaidQuickState.State <> SilaQaidEntryState.Editing) Then
-                Return SilaQaidLineSaveResult.Failure("", "", "BUSY")
+                Return VelratoQaidLineSaveResult.Failure("", "", "BUSY")
             End If
         End If
 
         ' The editor value is written into the row before validating. A value the editor rejects
         ' fails the save.
         If GridView1.ActiveEditor IsNot Nothing AndAlso Not GridView1.PostEditor() Then
-            Return SilaQaidLineSaveResult.Failure("EDITOR", "Note", "SAVE_FAILED")
+            Return VelratoQaidLineSaveResult.Failure("EDITOR", "Note", "SAVE_FAILED")
         End If
         GridView1.UpdateCurrentRow()
 
         ' An untouched row is treated as empty and is never saved or validated.
-        If Not line.HasStarted Then Return SilaQaidLineSaveResult.EmptyResult()
+        If Not line.HasStarted Then Return VelratoQaidLineSaveResult.EmptyResult()
 
         SilaQaidLineValidator.ApplyDefaultNote(line, QaidNote.Text)
         QaidQuickPopulateDocumentFields(line)
-        Dim validationContext As SilaQaidLineValidationContext = QaidQuickValidationContext()
+        Dim validationContext As VelratoQaidLineValidationContext = QaidQuickValidationContext()
         SilaQaidLineValidator.Normalize(line, validationContext)
-        Dim validation As SilaQaidLineValidationResult = SilaQaidLineValidator.Validate(line, validationContext)
-        If validation.State = SilaQaidLineValidationState.Empty Then Return SilaQaidLineSaveResult.EmptyResult()
+        Dim validation As VelratoQaidLineValidationResult = SilaQaidLineValidator.Validate(line, validationContext)
+        If validation.State = SilaQaidLineValidationState.Empty Then Return VelratoQaidLineSaveResult.EmptyResult()
         If validation.State <> SilaQaidLineValidationState.Valid Then
-            Dim incomplete As SilaQaidLineSaveResult = SilaQaidLineSaveResult.Incomplete(validation)
+            Dim incomplete As VelratoQaidLineSaveResult = VelratoQaidLineSaveResult.Incomplete(validation)
             If showMessage Then QaidQuickShowValidation(incomplete)
             Return incomplete
         End If
 
         ' A persisted line with no changes is reported as saved without calling the saver.
         If line.IDNumber > 0 AndAlso Not line.IsDirty Then
-            Return SilaQaidLineSaveResult.Success(line.IDNumber, line)
+            Return VelratoQaidLineSaveResult.Success(line.IDNumber, line)
         End If
 
         If Not QaidQuickConfirmItemBudget(line) Then
-            Return SilaQaidLineSaveResult.Failure("", "ProjectItemName", "BUDGET")
+            Return VelratoQaidLineSaveResult.Failure("", "ProjectItemName", "BUDGET")
         End If
 
         ' The Saving state is entered only after validation and the budget prompt, so a rejected
         ' or cancelled line never leaves the state busy.
         If manageState AndAlso Not _qaidQuickState.TryBegin(SilaQaidEntryState.Saving) Then
-            Return SilaQaidLineSaveResult.Failure("", "", "BUSY")
+            Return VelratoQaidLineSaveResult.Failure("", "", "BUSY")
         End If
 
         Dim isNewLine As Boolean = line.IDNumber <= 0
         Dim requestID As Guid = Guid.NewGuid
         Dim stopwatch As Stopwatch = Stopwatch.StartNew
-        Dim knownSaveResult As SilaQaidLineSaveResult = Nothing
+        Dim knownSaveResult As VelratoQaidLineSaveResult = Nothing
         Dim status As SilaSaveStatusOperation = SaveStatus.BeginOperation()
         Dim loading As IDisposable = SaveStatus.BeginLoading()
         Try
-            Dim result As SilaQaidLineSaveResult
+            Dim result As VelratoQaidLineSaveResult
             ' The first line of a journal that has no header yet goes through the path that
             ' commits the first line. Every other case must have its header saved first.
             If isNewLine AndAlso OBJ.ToDec(QaidID.Text, Nothing) <= 0 Then
@@ -433,7 +433,7 @@ Partial Public Class FrmQaidMaly
                 Dim headerOperation As String = ""
                 Dim headerErrorCode As String = ""
                 If Not QaidQuickEnsureExistingHeaderSaved(line, headerOperation, headerErrorCode) Then
-                    result = SilaQaidLineSaveResult.Failure(headerOperation, "", headerErrorCode)
+                    result = VelratoQaidLineSaveResult.Failure(headerOperation, "", headerErrorCode)
                 Else
                     ' The document fields are read again after the header step, so the line takes
                     ' the header values as they now stand on the form.
@@ -480,7 +480,7 @@ Partial Public Class FrmQaidMaly
                 Return knownSaveResult
             End If
             SilaQaidQuickGridDiagnostics.Write("SAVE_FAILED", requestID, line.QaidID, line.IDNumber, SilaQaidEntryState.Saving, "SAVE_EXCEPTION", stopwatch.ElapsedMilliseconds)
-            Dim failed As SilaQaidLineSaveResult = SilaQaidLineSaveResult.Failure("", "", "SAVE_EXCEPTION")
+            Dim failed As VelratoQaidLineSaveResult = VelratoQaidLineSaveResult.Failure("", "", "SAVE_EXCEPTION")
             If showMessage Then QaidQuickShowValidation(failed)
             Return failed
         Finally
@@ -492,7 +492,7 @@ Partial Public Class FrmQaidMaly
         End Try
     End Function
 
-    Private Function QaidQuickConfirmItemBudget(ByVal line As SilaQaidLineDraft) As Boolean
+    Private Function QaidQuickConfirmItemBudget(ByVal line As VelratoQaidLineDraft) As Boolean
         ' Without a project item, a project and an account there is nothing to check against, so
         ' the line passes.
         If line Is Nothing OrElse line.ProjectItemID <= 0 OrElse line.ProjectID <= 0 OrElse line.TreeID <= 0 Then Return True
@@ -508,7 +508,7 @@ Partial Public Class FrmQaidMaly
                                                            0D, 0, 0, line.IDNumber)
     End Function
 
-    Private Sub QaidQuickShowValidation(ByVal result As SilaQaidLineSaveResult)
+    Private Sub QaidQuickShowValidation(ByVal result As VelratoQaidLineSaveResult)
         ' This prevents stacked message boxes. The flag is cleared in Finally, so a throwing Show
         ' cannot leave saves blocked as BUSY.
         If _qaidQuickShowingValidation Then Return

@@ -137,11 +137,11 @@ Partial Public Class FrmQaidMaly
         If _columnPlan IsNot Nothing OrElse Not _qaidQuickGridEnabled Then Return
         ' The line options column is left out of printing.
         colLineOptions.OptionsColumn.Printable = DefaultBoolean.False
-        _columnPlan = SilaReportColumnPlan.Attach(
+        _columnPlan = VelratoReportColumnPlan.Attach(
             Me, GridView1, QaidColumnsVersion, AddressOf QaidColumnOrder,
             AddressOf QaidColumnDefaultsForOldLayout, AddressOf QaidColumnEnforce, AddressOf QaidColumnPrintWeight)
     End Sub
-    Friend ReadOnly Property QaidColumnPlan As SilaReportColumnPlan
+    Friend ReadOnly Property QaidColumnPlan As VelratoReportColumnPlan
         Get
             Return _columnPlan
         End Get
@@ -255,7 +255,7 @@ Partial Public Class FrmQaidMaly
         If nextColumn IsNot Nothing Then QaidQuickFocusLine(line, nextColumn, True)
         Return True
     End Function
-    Friend Function QaidQuickEmptyDraftAfterBalancedJournal(line As SilaQaidLineDraft) As Boolean
+    Friend Function QaidQuickEmptyDraftAfterBalancedJournal(line As VelratoQaidLineDraft) As Boolean
         If line Is Nothing OrElse line.IDNumber > 0 OrElse line.HasStarted OrElse _qaidQuickBook Is Nothing Then Return False
         Dim saved = _qaidQuickBook.Lines.Where(Function(item) item IsNot Nothing AndAlso item.IDNumber > 0).ToList()
         If saved.Count = 0 Then Return False
@@ -313,7 +313,7 @@ Partial Public Class FrmQaidMaly
         Return column Is colTreeName OrElse column Is colPartyName OrElse column Is colTreeCostName OrElse
             column Is colProjectName OrElse column Is colProjectItemName OrElse column Is colCurrName OrElse column Is colGarmetraAmalName
     End Function
-    Private Function QaidQuickLookupIsMissing(line As SilaQaidLineDraft, column As GridColumn) As Boolean
+    Private Function QaidQuickLookupIsMissing(line As VelratoQaidLineDraft, column As GridColumn) As Boolean
         If line Is Nothing OrElse column Is Nothing Then Return False
         ' A pending control account satisfies the account cell until its party is picked.
         If column Is colTreeName Then Return line.TreeID <= 0 AndAlso line.PendingControlTreeID <= 0
@@ -357,7 +357,7 @@ Partial Public Class FrmQaidMaly
         ' none is given.
         Return If(fallback, colCurrma)
     End Function
-    Private Sub QaidQuickFocusSaveIssue(line As SilaQaidLineDraft, result As SilaQaidLineSaveResult, fallback As GridColumn)
+    Private Sub QaidQuickFocusSaveIssue(line As VelratoQaidLineDraft, result As VelratoQaidLineSaveResult, fallback As GridColumn)
         ' Note errors point to the journal note in the header, not to a grid cell.
         If result.ErrorCode = "QAID_NOTE" OrElse result.ErrorCode = "MISSING_NOTE" Then
             QaidQuickFocusQaidNote()
@@ -368,7 +368,7 @@ Partial Public Class FrmQaidMaly
     Friend Sub QaidQuickHandleCellValueChanged(rowHandle As Integer, column As GridColumn)
         ' The flag stops the edits made below from re-entering this handler.
         If Not _qaidQuickGridEnabled OrElse _qaidQuickInternalChange OrElse column Is Nothing OrElse Not QaidQuickCanEdit() Then Return
-        Dim line = TryCast(GridView1.GetRow(rowHandle), SilaQaidLineDraft)
+        Dim line = TryCast(GridView1.GetRow(rowHandle), VelratoQaidLineDraft)
         If line Is Nothing Then Return
         _qaidQuickInternalChange = True
         Try
@@ -392,7 +392,7 @@ Partial Public Class FrmQaidMaly
     End Function
     Private Sub GridView1_QuickRowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles GridView1.RowCellStyle
         If Not _qaidQuickGridEnabled OrElse e Is Nothing OrElse e.RowHandle < 0 Then Return
-        Dim line = TryCast(GridView1.GetRow(e.RowHandle), SilaQaidLineDraft)
+        Dim line = TryCast(GridView1.GetRow(e.RowHandle), VelratoQaidLineDraft)
         If line Is Nothing Then Return
         ' An empty line date is greyed, and this takes precedence over the draft colour.
         If e.Column Is colLineDate AndAlso Not line.LineDate.HasValue Then

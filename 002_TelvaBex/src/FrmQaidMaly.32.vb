@@ -194,7 +194,7 @@ Partial Public Class FrmQaidMaly
         End If
     End Sub
 
-    Private Sub QaidQuickLoadLegacyEditors(line As SilaQaidLineDraft)
+    Private Sub QaidQuickLoadLegacyEditors(line As VelratoQaidLineDraft)
         IDNumber.Text = line.IDNumber.ToString()
         TreeID.Text = line.TreeID.ToString()
         TreeName.Text = line.TreeName
@@ -297,7 +297,7 @@ Partial Public Class FrmQaidMaly
             End If
         End If
 
-        Dim validationContext As SilaQaidLineValidationContext = QaidQuickValidationContext()
+        Dim validationContext As VelratoQaidLineValidationContext = QaidQuickValidationContext()
         validationContext.CanEdit = True
         Dim canClearOrderHeader As Boolean = currentQaidID = 0
         Dim headerDate As Date = Now.Date
@@ -316,7 +316,7 @@ Partial Public Class FrmQaidMaly
         ' open but new entries were chosen, today's date and an empty note are used instead, so
         ' the open entry's header is not copied. IsQaidFirst and IsQaidLast pass through only when
         ' no entry is open.
-        Dim importSettings = New SilaQaidImportSettings() With {
+        Dim importSettings = New VelratoQaidImportSettings() With {
             .DocumentType = CLng(OBJ.ToDec(DocumentType_Sheet, Nothing)),
             .NumberTableName = Convert.ToString(SelectedTblQaidlNo),
             .DefaultDate = If(canClearOrderHeader OrElse state.TargetQaidID > 0, headerDate, Now.Date),
@@ -331,7 +331,7 @@ Partial Public Class FrmQaidMaly
             .AppendDocumentID = appendDocumentID,
             .CanCreateAccounts = True,
             .SubLedgerEnabled = SilaSubLedgerSettings.IsEnabled()}
-        Dim hostContext = New SilaImportHostContext() With {
+        Dim hostContext = New VelratoImportHostContext() With {
             .FormType_Number = 11,
             .DocumentType_Sheet = importSettings.DocumentType,
             .CanCreateAccounts = True,

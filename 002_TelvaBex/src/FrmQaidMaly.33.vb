@@ -165,7 +165,7 @@ Partial Public Class FrmQaidMaly
         Return True
     End Function
 
-    Private Function QaidQuickBuildFirstLineRequest(line As SilaQaidLineDraft, context As SilaQaidLineValidationContext) As SilaQaidFirstLineCommitRequest
+    Private Function QaidQuickBuildFirstLineRequest(line As VelratoQaidLineDraft, context As VelratoQaidLineValidationContext) As SilaQaidFirstLineCommitRequest
         ' Falls back to today when the editor is empty or holds no date. Only the date part is
         ' sent.
         Dim documentDateValue As Date = Now.Date
@@ -213,23 +213,23 @@ Partial Public Class FrmQaidMaly
         }
     End Function
 
-    Private Function QaidQuickCommitFirstLine(line As SilaQaidLineDraft,
-                                              context As SilaQaidLineValidationContext,
-                                              ByRef errorText As String) As SilaQaidLineSaveResult
+    Private Function QaidQuickCommitFirstLine(line As VelratoQaidLineDraft,
+                                              context As VelratoQaidLineValidationContext,
+                                              ByRef errorText As String) As VelratoQaidLineSaveResult
         errorText = ""
         ' A pending reload from an earlier failed publication blocks any new commit.
         Dim preflightCode = QaidPendingSaveReloadCode()
-        If preflightCode <> "" Then Return SilaQaidLineSaveResult.Failure("", "", preflightCode)
-        If line Is Nothing Then Return SilaQaidLineSaveResult.Failure("LINE", "Currma", "SAVE_FAILED")
+        If preflightCode <> "" Then Return VelratoQaidLineSaveResult.Failure("", "", preflightCode)
+        If line Is Nothing Then Return VelratoQaidLineSaveResult.Failure("LINE", "Currma", "SAVE_FAILED")
 
         Dim headerCode As String = ""
         If Not QaidQuickPrepareHeaderForSave(errorText, headerCode) Then
-            Return SilaQaidLineSaveResult.Failure(errorText, "", headerCode)
+            Return VelratoQaidLineSaveResult.Failure(errorText, "", headerCode)
         End If
 
         If _qaidQuickFirstLineCommitter Is Nothing Then
             errorText = "تعذر تجهيز خدمة حفظ القيد."
-            Return SilaQaidLineSaveResult.Failure(errorText, "", "SAVE_FAILED")
+            Return VelratoQaidLineSaveResult.Failure(errorText, "", "SAVE_FAILED")
         End If
         Dim result = _qaidQuickFirstLineCommitter.Commit(QaidQuickBuildFirstLineRequest(line, context))
         ' Success is accepted only when Succeeded is set and QaidMalyID, QaidID and IDNumber are
@@ -239,7 +239,7 @@ Partial Public Class FrmQaidMaly
             Dim code As String = If(result Is Nothing, "NO_RESULT", result.ErrorCode)
             QaidRecordNativeSaveFailure(code)
             SilaQaidWorkflowDiagnostics.Write("FIRST_LINE_COMMIT_FAILED", 0, code)
-            Dim failure = SilaQaidLineSaveResult.Failure(
+            Dim failure = VelratoQaidLineSaveResult.Failure(
                 "", If(result Is Nothing, "", result.FocusField), code)
             errorText = SilaQaidSaveFeedback.MessageFor(failure)
             Return failure
@@ -248,8 +248,8 @@ Partial Public Class FrmQaidMaly
         Return QaidPublishFirstLineKnownResult(line, result)
     End Function
 
-    Friend Function QaidPublishFirstLineKnownResult(line As SilaQaidLineDraft,
-                                                    result As SilaQaidFirstLineCommitResult) As SilaQaidLineSaveResult
+    Friend Function QaidPublishFirstLineKnownResult(line As VelratoQaidLineDraft,
+                                                    result As SilaQaidFirstLineCommitResult) As VelratoQaidLineSaveResult
         ' The caller must pass a committed result that carries the persisted line and a positive
         ' IDNumber.
         If result Is Nothing OrElse Not result.Succeeded OrElse
@@ -288,13 +288,13 @@ Partial Public Class FrmQaidMaly
                                       " ] رقم تسلسل: [ " & result.QaidMalyID &
                                       " ] عند الساعة: " & Now & " ")
             End If
-            Return SilaQaidLineSaveResult.Success(result.IDNumber, line)
+            Return VelratoQaidLineSaveResult.Success(result.IDNumber, line)
         Catch ex As Exception
             _qaidKnownSaveNeedsReload = True
             line.RequiresReconcile = True
             SilaQaidWorkflowDiagnostics.Write("FIRST_LINE_KNOWN_COMMIT_UI_FAILED",
                                               result.QaidID, ex.GetType().Name)
-            Return SilaQaidLineSaveResult.Success(result.IDNumber, result.PersistedLine)
+            Return VelratoQaidLineSaveResult.Success(result.IDNumber, result.PersistedLine)
         Finally
             loading.Dispose()
         End Try
@@ -304,7 +304,7 @@ Partial Public Class FrmQaidMaly
         errorText = ""
         Dim preflightCode = QaidPendingSaveReloadCode()
         If preflightCode <> "" Then
-            errorText = SilaQaidSaveFeedback.MessageFor(SilaQaidLineSaveResult.Failure("", "", preflightCode))
+            errorText = SilaQaidSaveFeedback.MessageFor(VelratoQaidLineSaveResult.Failure("", "", preflightCode))
             Return False
         End If
         ' Only a brand-new entry may take this path. An existing QaidID or IDNumber on the form
@@ -314,7 +314,7 @@ Partial Public Class FrmQaidMaly
             Return False
         End If
 
-        Dim line = QaidCaptureLegacyEditors(New SilaQaidLineDraft() With {.DocumentWait = 1, .Del = 0})
+        Dim line = QaidCaptureLegacyEditors(New VelratoQaidLineDraft() With {.DocumentWait = 1, .Del = 0})
         Dim context = QaidQuickValidationContext()
         context.CanEdit = True
         ' The commit service is created on first use. A failure to resolve the connection is
@@ -334,7 +334,7 @@ Partial Public Class FrmQaidMaly
         ' The database commit succeeded but the form could not be updated. The caller gets False
         ' and must reload instead of saving again.
         If _qaidKnownSaveNeedsReload Then
-            errorText = SilaQaidSaveFeedback.MessageFor(SilaQaidLineSaveResult.Failure("", "", "KNOWN_COMMIT_RELOAD"))
+            errorText = SilaQaidSaveFeedback.MessageFor(VelratoQaidLineSaveResult.Failure("", "", "KNOWN_COMMIT_RELOAD"))
             Return False
         End If
 
@@ -361,13 +361,13 @@ Partial Public Class FrmQaidMaly
         Catch ex As Exception
             _qaidKnownSaveNeedsReload = True
             QaidGridLastSaveSucceeded = False
-            errorText = SilaQaidSaveFeedback.MessageFor(SilaQaidLineSaveResult.Failure("", "", "KNOWN_COMMIT_RELOAD"))
+            errorText = SilaQaidSaveFeedback.MessageFor(VelratoQaidLineSaveResult.Failure("", "", "KNOWN_COMMIT_RELOAD"))
             SilaQaidWorkflowDiagnostics.Write("FIRST_LEGACY_PUBLICATION", CLng(OBJ.ToDec(QaidID.Text, Nothing)), ex.GetType().Name)
             Return False
         End Try
     End Function
 
-    Private Function QaidQuickEnsureExistingHeaderSaved(line As SilaQaidLineDraft,
+    Private Function QaidQuickEnsureExistingHeaderSaved(line As VelratoQaidLineDraft,
                                                         ByRef errorText As String,
                                                         Optional ByRef errorCode As String = "") As Boolean
         errorText = ""
@@ -413,7 +413,7 @@ Partial Public Class FrmQaidMaly
         errorCode = ""
         Return True
     End Function
-    Friend Property ReminderTarget As SilaReminderItem
+    Friend Property ReminderTarget As VelratoReminderItem
 
     ''' <summary>
     ''' The reminder time is saved by its own statement. A failure is only logged and never fails
@@ -455,7 +455,7 @@ Partial Public Class FrmQaidMaly
         End Try
     End Sub
 
-    Private Sub QaidQuickAfterLineSaved(line As SilaQaidLineDraft, wasNew As Boolean)
+    Private Sub QaidQuickAfterLineSaved(line As VelratoQaidLineDraft, wasNew As Boolean)
         If line Is Nothing OrElse line.IDNumber <= 0 Then Return
         ' The form is marked dirty even in BarQaidTaswya mode; only the history entry is skipped.
         is_Dirty = True

@@ -83,7 +83,7 @@ Partial Public Class FrmQaidMaly
     ''' Returns "" for Nothing or an unlisted code. Callers treat "" as a reason to show full error
     ''' details instead.
     ''' </summary>
-    Friend Shared Function QaidCopyRuleReason(ByVal result As VelratoQaidBatchCommitResult) As String
+    Friend Shared Function QaidCopyRuleReason(ByVal result As SilaQaidBatchCommitResult) As String
         If result Is Nothing Then
             Return ""
         End If
@@ -130,7 +130,7 @@ Partial Public Class FrmQaidMaly
             ' type is a receipt copy type.
             If _qaidHeaderIdentity.IsPersisted AndAlso Not _qaidHeaderIdentity.IsManualFor(CLng(DocumentType_Sheet)) Then
                 Try
-                    receiptSource = VelratoQaidFirstLineCommitService.AutomaticJournalCopyType(VelratoQaidFirstLineCommitService.ReceiptCopySheetType(OBJ.SQLconn.ConnectionString, _qaidHeaderIdentity.DocumentType))
+                    receiptSource = SilaQaidFirstLineCommitService.AutomaticJournalCopyType(SilaQaidFirstLineCommitService.ReceiptCopySheetType(OBJ.SQLconn.ConnectionString, _qaidHeaderIdentity.DocumentType))
                     If Not receiptSource Then
                         Return False
                     End If
@@ -162,7 +162,7 @@ Partial Public Class FrmQaidMaly
                 End If
                 Dim context As VelratoQaidLineValidationContext = QaidQuickValidationContext()
                 context.CanEdit = True
-                Dim request As VelratoQaidFirstLineCommitRequest = QaidQuickBuildFirstLineRequest(New VelratoQaidLineDraft(), context)
+                Dim request As SilaQaidFirstLineCommitRequest = QaidQuickBuildFirstLineRequest(New VelratoQaidLineDraft(), context)
                 ' The copy gets no reserved document ID, an empty document number and the current
                 ' date and time, not the source's values.
                 request.ReservedDocumentID = 0
@@ -178,8 +178,8 @@ Partial Public Class FrmQaidMaly
                     End If
                     request.ShiftID = CLng(OBJ.ToDec(shiftLabel.Text, Nothing))
                 End Using
-                Dim service As New VelratoQaidFirstLineCommitService(currentSource)
-                Dim result As VelratoQaidBatchCommitResult = If(receiptSource, service.CopyReceiptJournal(_qaidHeaderIdentity.QaidID, _qaidHeaderIdentity.DocumentType, _qaidHeaderIdentity.DocumentID, request), service.CopyManual(_qaidHeaderIdentity.QaidID, _qaidHeaderIdentity.DocumentType, _qaidHeaderIdentity.DocumentID, request))
+                Dim service As New SilaQaidFirstLineCommitService(currentSource)
+                Dim result As SilaQaidBatchCommitResult = If(receiptSource, service.CopyReceiptJournal(_qaidHeaderIdentity.QaidID, _qaidHeaderIdentity.DocumentType, _qaidHeaderIdentity.DocumentID, request), service.CopyManual(_qaidHeaderIdentity.QaidID, _qaidHeaderIdentity.DocumentType, _qaidHeaderIdentity.DocumentID, request))
                 If Not result.Succeeded Then
                     ' Only COMMIT_OUTCOME_UNKNOWN blocks later copies. Other failures may be
                     ' retried.
@@ -199,7 +199,7 @@ Partial Public Class FrmQaidMaly
                 _qaidCopyPending = result
                 _qaidCopyPendingSource = currentSource
             End If
-            Dim copyResult As VelratoQaidBatchCommitResult = _qaidCopyPending
+            Dim copyResult As SilaQaidBatchCommitResult = _qaidCopyPending
             Using copyForm As New FrmQaidMaly() With {.FormType_Number = 11, .DocumentType_Sheet = CInt(copyResult.CopySheet), .SelectedQaidID = copyResult.QaidID, .Tag = Me.Tag}
                 copyForm._qaidCopyExpected = copyResult
                 copyForm._qaidCopyPendingSource = _qaidCopyPendingSource
@@ -232,7 +232,7 @@ Partial Public Class FrmQaidMaly
     Private Sub QaidAcknowledgeCopyPublication()
         QaidAcknowledgeReminderPublication()
         QaidAcknowledgeRevaluationPublication()
-        Dim expected As VelratoQaidBatchCommitResult = _qaidCopyExpected
+        Dim expected As SilaQaidBatchCommitResult = _qaidCopyExpected
         If expected IsNot Nothing AndAlso _qaidCopyPublication IsNot Nothing AndAlso String.Equals(_qaidCopyPendingSource, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) AndAlso _qaidHeaderIdentity.IsPersisted AndAlso _qaidHeaderIdentity.QaidID = expected.QaidID AndAlso _qaidHeaderIdentity.DocumentID = expected.QaidMalyID AndAlso _qaidHeaderIdentity.DocumentType = expected.CopySheet AndAlso CLng(OBJ.ToDec(QaidID.Text, Nothing)) = expected.QaidID Then
             ' A repeated line ID rejects the display, just like a foreign line.
             Dim seenLines As New HashSet(Of Long)()
@@ -333,11 +333,11 @@ Partial Public Class FrmQaidMaly
                 ' the snapshot, not from live data.
                 Using connection As New SqlConnection(source)
                     connection.Open()
-                    snapshot = VelratoQaidFirstLineCommitService.CaptureOpeningSource(connection, Nothing, currencyMode)
+                    snapshot = SilaQaidFirstLineCommitService.CaptureOpeningSource(connection, Nothing, currencyMode)
                 End Using
                 Dim defaultCurrency As Long = CLng(OBJ.ToDec(CurrID.Text, Nothing))
                 Dim defaultCost As Long = CLng(OBJ.ToDec(TreeCostID.Text, Nothing))
-                Dim lines As List(Of VelratoQaidLineDraft) = VelratoQaidFirstLineCommitService.BuildOpeningLines(snapshot, currencyMode, defaultCurrency, defaultCost)
+                Dim lines As List(Of VelratoQaidLineDraft) = SilaQaidFirstLineCommitService.BuildOpeningLines(snapshot, currencyMode, defaultCurrency, defaultCost)
                 ' No balances means no proposal is stored.
                 If lines.Count = 0 Then
                     XtraMessageBox.Show("لا يوجد أرصدة لجلبها.", "رسالة")
@@ -345,7 +345,7 @@ Partial Public Class FrmQaidMaly
                 End If
                 Dim context As VelratoQaidLineValidationContext = QaidQuickValidationContext()
                 context.CanEdit = True
-                Dim request As VelratoQaidFirstLineCommitRequest = QaidQuickBuildFirstLineRequest(New VelratoQaidLineDraft(), context)
+                Dim request As SilaQaidFirstLineCommitRequest = QaidQuickBuildFirstLineRequest(New VelratoQaidLineDraft(), context)
                 request.ReservedDocumentID = 0
                 request.QaidNote = "القيد الإفتتاحي"
                 request.IsQaidFirst = 1

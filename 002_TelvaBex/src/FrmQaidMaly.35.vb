@@ -26,7 +26,7 @@ Partial Public Class FrmQaidMaly
 
         ' Each line is checked for its project before the shift is prepared or anything is saved.
         ' Any refusal leaves the draft held.
-        For Each line As SilaQaidLineDraft In _qaidOpeningLines
+        For Each line As VelratoQaidLineDraft In _qaidOpeningLines
             If line.CurrSarf <= 0 Then
                 Dim CurrName As String = line.CurrID.ToString
                 For Each rowCurrency As DataRow In _qaidOpeningSnapshot.Tables("Currency").Rows
@@ -174,7 +174,7 @@ Partial Public Class FrmQaidMaly
                 If CurrSarf.Visible Then CurrSarf.Select()
                 Return False
             End If
-            Dim first = QaidCaptureLegacyEditors(New SilaQaidLineDraft() With {.DocumentWait = 1, .Del = 0})
+            Dim first = QaidCaptureLegacyEditors(New VelratoQaidLineDraft() With {.DocumentWait = 1, .Del = 0})
             ' Proposal amounts come from the balance read for TreeID_QaidTaswya. If the edited
             ' account differs, that balance is re-read and the user must save again to confirm the
             ' new amount, rather than saving against the old balance.
@@ -272,7 +272,7 @@ Partial Public Class FrmQaidMaly
         Return True
     End Function
 
-    Private Function QaidEnsureSettlementProject(line As SilaQaidLineDraft) As Boolean
+    Private Function QaidEnsureSettlementProject(line As VelratoQaidLineDraft) As Boolean
         ' The helper works on editors, so temporary ones carry the line's project values in and
         ' out. projectName follows the form's own enabled state.
         Using projectId As New TextEdit(), projectName As New TextEdit(), itemId As New TextEdit()

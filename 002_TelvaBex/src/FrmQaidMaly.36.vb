@@ -22,8 +22,8 @@ Partial Public Class FrmQaidMaly
             XtraMessageBox.Show("مقترح التسوية تابع لشركته الأصلية. عد إليها لاستكماله دون حفظ في شركة أخرى.", "رسالة")
             Return False
         End If
-        Dim firstLine As SilaQaidLineDraft = _qaidSettlementFirst
-        Dim offset As SilaQaidLineDraft = _qaidSettlementOffset
+        Dim firstLine As VelratoQaidLineDraft = _qaidSettlementFirst
+        Dim offset As VelratoQaidLineDraft = _qaidSettlementOffset
         Dim request As SilaQaidFirstLineCommitRequest = _qaidSettlementRequest
         If firstLine Is Nothing OrElse offset Is Nothing OrElse request Is Nothing Then Return False
         ' The offset line is created with TreeID 0, so the exchange-difference account is chosen
@@ -37,7 +37,7 @@ Partial Public Class FrmQaidMaly
             If Not SilaShiftService.PrepareFinancialShift(Me, shiftReader) Then Return False
             request.ShiftID = OBJ.ToDec(shiftReader.Text)
         End Using
-        Dim validationContext As SilaQaidLineValidationContext = QaidQuickValidationContext()
+        Dim validationContext As VelratoQaidLineValidationContext = QaidQuickValidationContext()
         validationContext.CanEdit = True
         request.ValidationContext = validationContext
         Dim result As SilaQaidBatchCommitResult = New SilaQaidFirstLineCommitService(_qaidSettlementSource).SettleCurrencyDraft(request, firstLine, offset, _qaidSettlementForeign, _qaidSettlementBase, _qaidSettlementTarget, _qaidSettlementBaseCurrency)
@@ -68,7 +68,7 @@ Partial Public Class FrmQaidMaly
         Return _qaidRevaluationKnown Is Nothing
     End Function
 
-    Private Function QaidSelectSettlementAccount(line As SilaQaidLineDraft, title As String) As Boolean
+    Private Function QaidSelectSettlementAccount(line As VelratoQaidLineDraft, title As String) As Boolean
         Using frmFind As New FrmSearchTree
             frmFind.Text = title
             ' Only leaf accounts can be picked, meaning accounts that are not a parent in TblTree.
@@ -92,7 +92,7 @@ Partial Public Class FrmQaidMaly
         If QaidPendingSaveReloadCode() <> "" OrElse CLng(OBJ.ToDec(QaidID.Text)) <> 0 Then Return False
         ' Editor values seed the line. IDs and amounts are then zeroed so it starts as a new line
         ' with no amounts.
-        Dim firstLine As SilaQaidLineDraft = QaidCaptureLegacyEditors(New SilaQaidLineDraft)
+        Dim firstLine As VelratoQaidLineDraft = QaidCaptureLegacyEditors(New VelratoQaidLineDraft)
         firstLine.IDNumber = 0
         firstLine.QaidID = 0
         firstLine.DocumentID = 0
@@ -139,7 +139,7 @@ Partial Public Class FrmQaidMaly
         firstLine.da = If(requiredDifference < 0D, -requiredDifference, 0D)
         ' The offset mirrors the first line in the system currency at rate 1 with sides swapped,
         ' so the entry balances.
-        Dim offset As SilaQaidLineDraft = firstLine.CloneForSqlWrite
+        Dim offset As VelratoQaidLineDraft = firstLine.CloneForSqlWrite
         offset.TreeID = 0
         offset.TreeName = ""
         offset.CurrID = OBJ.ToDec(SysCurrID)
@@ -156,7 +156,7 @@ Partial Public Class FrmQaidMaly
         _qaidSettlementTarget = targetTotal
         _qaidSettlementSource = sourceConnection
         _qaidSettlementBaseCurrency = OBJ.ToDec(SysCurrID)
-        Dim firstValidationContext As SilaQaidLineValidationContext = QaidQuickValidationContext()
+        Dim firstValidationContext As VelratoQaidLineValidationContext = QaidQuickValidationContext()
         firstValidationContext.CanEdit = True
         _qaidSettlementRequest = QaidQuickBuildFirstLineRequest(firstLine, firstValidationContext)
         _qaidSettlementRequest.QaidNote = firstLine.Note
@@ -230,7 +230,7 @@ Partial Public Class FrmQaidMaly
         If QaidQuickGridEnabled Then
             ' The grid must be bound to the quick book's own line list, not a copy.
             If _qaidQuickBook Is Nothing OrElse GridControl1.DataSource IsNot _qaidQuickBook.Lines Then Return
-            For Each drft As SilaQaidLineDraft In _qaidQuickBook.Lines
+            For Each drft As VelratoQaidLineDraft In _qaidQuickBook.Lines
                 ' Unsaved lines have no ID and are not part of the stored entry.
                 If drft.IDNumber <= 0 Then Continue For
                 If drft.QaidID <> expected.QaidID OrElse drft.DocumentType <> expected.PostedSheet OrElse drft.DocumentID <> expected.QaidMalyID OrElse Not seen.Add(drft.IDNumber) Then Return
@@ -303,7 +303,7 @@ Partial Public Class FrmQaidMaly
         If table Is Nothing Then Return
         For Each row As DataRow In table.Rows
             Try
-                Dim drft As SilaQaidLineDraft = SilaQaidLineSqlWriter.FromLoadedRow(row)
+                Dim drft As VelratoQaidLineDraft = SilaQaidLineSqlWriter.FromLoadedRow(row)
                 ' Only lines of the displayed entry are kept. Rows that cannot be read are
                 ' skipped.
                 If drft.IDNumber > 0 AndAlso drft.QaidID = CLng(OBJ.ToDec(QaidID.Text)) Then _qaidLegacyOpenings(drft.IDNumber) = drft
@@ -312,7 +312,7 @@ Partial Public Class FrmQaidMaly
         Next
     End Sub
 
-    Private Function QaidReadLegacyLineOpening(lineID As Long) As SilaQaidLineDraft
+    Private Function QaidReadLegacyLineOpening(lineID As Long) As VelratoQaidLineDraft
         Using SqlConnection1 As New SqlClient.SqlConnection(OBJ.SQLconn.ConnectionString)
             SqlConnection1.Open()
             Return SilaQaidLineSqlWriter.ReadPersistedLine(SqlConnection1, Nothing, OBJ.ToDec(QaidID.Text), lineID)
@@ -323,12 +323,12 @@ Partial Public Class FrmQaidMaly
         ' The old snapshot is removed first, so a failed open leaves no stale snapshot.
         _qaidLegacyOpenings.Remove(lineID)
         Try
-            Dim opening As SilaQaidLineDraft = QaidReadLegacyLineOpening(lineID)
+            Dim opening As VelratoQaidLineDraft = QaidReadLegacyLineOpening(lineID)
             If opening Is Nothing Then Return "لم يعد البند تابعاً للقيد المفتوح. أعد تحميل القيد."
             Dim rowError As String = OBJ.GetDataRowByQuery(query, GroupQaidRow)
             If Not String.IsNullOrWhiteSpace(rowError) Then Return rowError
             ' Reading the stored line again confirms it did not change while the editors loaded.
-            Dim confirmed As SilaQaidLineDraft = QaidReadLegacyLineOpening(lineID)
+            Dim confirmed As VelratoQaidLineDraft = QaidReadLegacyLineOpening(lineID)
             If Not opening.OpeningMatches(confirmed) Then Return "تغير البند أثناء فتحه. بقيت البيانات ظاهرة؛ أعد تحميله قبل الحفظ."
             _qaidLegacyOpeningSource = OBJ.SQLconn.ConnectionString
             _qaidLegacyOpenings(lineID) = opening
@@ -338,9 +338,9 @@ Partial Public Class FrmQaidMaly
         End Try
     End Function
 
-    Friend Function QaidCaptureLegacyEditors(opening As SilaQaidLineDraft) As SilaQaidLineDraft
+    Friend Function QaidCaptureLegacyEditors(opening As VelratoQaidLineDraft) As VelratoQaidLineDraft
         If opening Is Nothing Then Return Nothing
-        Dim drft As SilaQaidLineDraft = opening.CloneForSqlWrite
+        Dim drft As VelratoQaidLineDraft = opening.CloneForSqlWrite
         drft.TreeID = OBJ.ToDec(TreeID.Text)
         drft.TreeName = TreeName.Text
         QaidEditorApplyPendingParty(drft)

@@ -25,18 +25,18 @@ Partial Public Class FrmQaidMaly
         End If
 
         Dim current = QaidCaptureLegacyEditors(opening)
-        Dim edits As VelratoJournalHeaderEdit = Nothing
+        Dim edits As SilaJournalHeaderEdit = Nothing
         Dim reason = ""
         If Not QaidTryCapturePendingHeader(edits, reason) Then Return VelratoQaidLineSaveResult.Failure("", "", reason)
 
         current.PendingHeaderSnapshot = edits
-        Dim writer As New VelratoQaidLineSqlWriter(OBJ.SQLconn.ConnectionString, opening.DocumentType)
+        Dim writer As New SilaQaidLineSqlWriter(OBJ.SQLconn.ConnectionString, opening.DocumentType)
         Dim context = QaidQuickValidationContext()
         ' Editing needs four things: the loaded access mode allows edits, the row group is
         ' enabled, DocumentWait is 1 (not posted), and Del is not 1.
         context.CanEdit = QaidCanEditLoadedDocument() AndAlso GroupQaidRow.Enabled AndAlso OBJ.ToDec(DocumentWait.Text) = 1 AndAlso OBJ.ToDec(Del.Text) <> 1
         Dim operation = SaveStatus.BeginOperation()
-        Dim result = New VelratoQaidLineSaveCoordinator(writer).Save(current, context)
+        Dim result = New SilaQaidLineSaveCoordinator(writer).Save(current, context)
         If result.Status = VelratoQaidLineSaveStatus.Saved Then
             SaveStatus.ReportSaved(operation, "تم حفظ بند القيد")
             ' A save that needs reconciling leaves the opening snapshot and the header snapshot as
@@ -82,16 +82,16 @@ Partial Public Class FrmQaidMaly
             .Del = 0
         }
         Dim current = QaidCaptureLegacyEditors(opening)
-        Dim edits As VelratoJournalHeaderEdit = Nothing
+        Dim edits As SilaJournalHeaderEdit = Nothing
         Dim reason = ""
         If Not QaidTryCapturePendingHeader(edits, reason) Then Return VelratoQaidLineSaveResult.Failure("", "", reason)
 
         current.PendingHeaderSnapshot = edits
         Dim context = QaidQuickValidationContext()
         context.CanEdit = QaidCanEditLoadedDocument() AndAlso GroupQaidRow.Enabled AndAlso OBJ.ToDec(DocumentWait.Text) = 1 AndAlso OBJ.ToDec(Del.Text) <> 1
-        Dim writer As New VelratoQaidLineSqlWriter(OBJ.SQLconn.ConnectionString, opening.DocumentType)
+        Dim writer As New SilaQaidLineSqlWriter(OBJ.SQLconn.ConnectionString, opening.DocumentType)
         Dim operation = SaveStatus.BeginOperation()
-        Dim result = New VelratoQaidLineSaveCoordinator(writer).Save(current, context)
+        Dim result = New SilaQaidLineSaveCoordinator(writer).Save(current, context)
         If result.Status = VelratoQaidLineSaveStatus.Saved Then
             SaveStatus.ReportSaved(operation, "تم حفظ بند القيد")
             If current.RequiresReconcile Then
@@ -196,7 +196,7 @@ Partial Public Class FrmQaidMaly
             End If
             IsQaidFirst.EditValue = If(opening = 1, 1, 0)
             Dim validationHeader = OBJ.ReadJournalHeaderSnapshot(requestedQaidID)
-            If Not VelratoJournalHeaderEdit.SameSnapshot(firstHeader, validationHeader) Then
+            If Not SilaJournalHeaderEdit.SameSnapshot(firstHeader, validationHeader) Then
                 QaidResetHeaderCommandSnapshot()
                 QaidShowOpenFailure(requestedQaidID, "HEADER_CHANGED_DURING_LOAD")
                 Return False
@@ -365,7 +365,7 @@ Partial Public Class FrmQaidMaly
         End Try
     End Sub
 
-    Private Function QaidTryCapturePendingHeader(ByRef edits As VelratoJournalHeaderEdit, ByRef reason As String) As Boolean
+    Private Function QaidTryCapturePendingHeader(ByRef edits As SilaJournalHeaderEdit, ByRef reason As String) As Boolean
         edits = Nothing
         ' Preset so that both the early return and an exception report HEADER_SNAPSHOT_REQUIRED.
         reason = "HEADER_SNAPSHOT_REQUIRED"
@@ -374,7 +374,7 @@ Partial Public Class FrmQaidMaly
                Not String.Equals(_qaidHeaderSource, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) Then
                 Return False
             End If
-            edits = New VelratoJournalHeaderEdit(_qaidStoredHeader, _qaidOpeningControls, QaidCaptureHeaderControls(_qaidStoredHeader))
+            edits = New SilaJournalHeaderEdit(_qaidStoredHeader, _qaidOpeningControls, QaidCaptureHeaderControls(_qaidStoredHeader))
             reason = ""
             Return True
         Catch
@@ -398,8 +398,8 @@ Partial Public Class FrmQaidMaly
                 ' With captureEdits False, a copy of the opening controls is used, so no form
                 ' edits go with the posting change.
                 Dim current = If(captureEdits, QaidCaptureHeaderControls(_qaidStoredHeader), _qaidOpeningControls.Copy())
-                Dim edits = VelratoJournalHeaderEdit.CaptureForPosting(_qaidStoredHeader, _qaidOpeningControls, current)
-                Dim postingService As New VelratoQaidDocumentCommandService(VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing))
+                Dim edits = SilaJournalHeaderEdit.CaptureForPosting(_qaidStoredHeader, _qaidOpeningControls, current)
+                Dim postingService As New SilaQaidDocumentCommandService(VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing))
                 saved = postingService.TrySaveHeaderAndSetPostingState(
                     CLng(OBJ.ToDec(QaidID.Text)), CLng(OBJ.ToDec(DocumentType_Sheet)),
                     targetDocumentWait, edits, reason)

@@ -121,7 +121,7 @@ Partial Public Class FrmQaidMaly
         ' The number is read from the text box here on the UI thread, so the background load only
         ' receives a plain value.
         Dim qaidNumber As Long = OBJ.ToDec(QaidID.Text, Nothing)
-        Dim lines As List(Of SilaQaidLineDraft) = Nothing
+        Dim lines As List(Of VelratoQaidLineDraft) = Nothing
         Dim ex As Exception = Nothing
 
         Try
@@ -129,7 +129,7 @@ Partial Public Class FrmQaidMaly
             If qaidNumber > 0 Then
                 lines = Await Task.Run(Function() _qaidQuickWriter.LoadLines(qaidNumber))
             Else
-                lines = New List(Of SilaQaidLineDraft)()
+                lines = New List(Of VelratoQaidLineDraft)()
             End If
         Catch callEx As Exception
             ex = callEx

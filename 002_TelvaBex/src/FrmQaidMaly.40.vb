@@ -3,7 +3,7 @@ Partial Public Class FrmQaidMaly
 
 #Region "Events"
 
-    Friend Delegate Sub ReminderReadAcknowledgedEventHandler(ByVal item As SilaReminderItem)
+    Friend Delegate Sub ReminderReadAcknowledgedEventHandler(ByVal item As VelratoReminderItem)
 
 #End Region
 

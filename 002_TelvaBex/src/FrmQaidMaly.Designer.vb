@@ -6,7 +6,7 @@ Partial Class FrmQaidMaly
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
-        Me.ClassificationEditor = New TelvaBex.SilaDocumentClassificationEditor()
+        Me.ClassificationEditor = New TelvaBex.VelratoDocumentClassificationEditor()
         Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FrmQaidMaly))
         Me.BtnImageEdit = New DevExpress.XtraEditors.Repository.RepositoryItemImageEdit()

@@ -5,7 +5,7 @@ Imports DevExpress.XtraGrid.Views.Base
 Partial Public Class FrmQaidMaly
     Inherits DevExpress.XtraEditors.XtraForm
 
-        Friend Sub QaidQuickApplyActiveEditorStyle(Optional line As SilaQaidLineDraft = Nothing)
+        Friend Sub QaidQuickApplyActiveEditorStyle(Optional line As VelratoQaidLineDraft = Nothing)
             If Not _qaidQuickGridEnabled Then Return
 
             Dim editor = GridView1.ActiveEditor
@@ -100,7 +100,7 @@ Partial Public Class FrmQaidMaly
             QaidQuickFocusLine(line, focusColumn, True)
         End Sub
 
-        Private Function QaidQuickSelectAccount(line As SilaQaidLineDraft) As Boolean
+        Private Function QaidQuickSelectAccount(line As VelratoQaidLineDraft) As Boolean
             Using frm As New FrmSearchTree()
                 ' Only leaf accounts, meaning accounts that are no other account's parent.
                 frm.SQLConditional = " WHERE a.TreeID NOT IN (SELECT TreeParentID FROM TblTree)"
@@ -149,7 +149,7 @@ Partial Public Class FrmQaidMaly
             End Using
         End Function
 
-        Private Function QaidQuickSelectParty(line As SilaQaidLineDraft) As Boolean
+        Private Function QaidQuickSelectParty(line As VelratoQaidLineDraft) As Boolean
             If Not QaidSubLedgerLayoutActive() Then Return False
 
             ' Parties are listed per control account, so one must be pending first.
@@ -180,7 +180,7 @@ Partial Public Class FrmQaidMaly
             End Using
         End Function
 
-        Private Sub QaidQuickSelectCostCenter(line As SilaQaidLineDraft)
+        Private Sub QaidQuickSelectCostCenter(line As VelratoQaidLineDraft)
             If TreeCostName.ReadOnly Then Return
             Dim cost As New FrmTreeCost()
             cost.FormBorderStyle = FormBorderStyle.FixedToolWindow
@@ -196,7 +196,7 @@ Partial Public Class FrmQaidMaly
             End Try
         End Sub
 
-        Private Sub QaidQuickSelectProject(line As SilaQaidLineDraft)
+        Private Sub QaidQuickSelectProject(line As VelratoQaidLineDraft)
             If Not QaidProjectName.Enabled OrElse QaidProjectName.ReadOnly Then Return
             Using project As New FrmProject()
                 project.FormBorderStyle = FormBorderStyle.FixedToolWindow
@@ -222,7 +222,7 @@ Partial Public Class FrmQaidMaly
             End If
         End Sub
 
-        Private Sub QaidQuickSelectProjectItem(line As SilaQaidLineDraft)
+        Private Sub QaidQuickSelectProjectItem(line As VelratoQaidLineDraft)
             If Not QaidProjectName.Enabled OrElse QaidProjectName.ReadOnly Then Return
             ' With no project yet, pick the project instead. That dialog also returns the item.
             If line.ProjectID <= 0 Then
@@ -241,7 +241,7 @@ Partial Public Class FrmQaidMaly
             End Using
         End Sub
 
-        Private Sub QaidQuickSelectCurrency(line As SilaQaidLineDraft)
+        Private Sub QaidQuickSelectCurrency(line As VelratoQaidLineDraft)
             Dim currency As New FrmSearch()
             currency.Query = "SELECT CurrID AS i, CurrID AS no, CurrName AS name, CurrCost AS Col5, CurrSarf AS Col6 FROM TblCurrency WHERE Del<>1"
             currency.GridView1.Columns.ColumnByName("colName").Caption = "العـمـلــة"
@@ -269,7 +269,7 @@ Partial Public Class FrmQaidMaly
             SilaQaidLineValidator.Normalize(line, QaidQuickValidationContext())
         End Sub
 
-        Private Sub QaidQuickSelectWorkOrder(line As SilaQaidLineDraft)
+        Private Sub QaidQuickSelectWorkOrder(line As VelratoQaidLineDraft)
             If Not GarmetraAmalName.Enabled OrElse GarmetraAmalName.ReadOnly Then Return
             Dim workOrder As New FrmSearchGarmetraAmal()
             workOrder.DocumentTypeNumber = 7777

@@ -147,9 +147,9 @@ Partial Public Class FrmQaidMaly
     Private _qaidQuickGridEnabled As Boolean
     Private _qaidQuickBook As VelratoQaidLineBook
     Private _qaidQuickState As VelratoQaidEntryCoordinator
-    Private _qaidQuickWriter As VelratoQaidLineSqlWriter
-    Private _qaidQuickSaver As VelratoQaidLineSaveCoordinator
-    Private _qaidQuickFirstLineCommitter As VelratoQaidFirstLineCommitService
+    Private _qaidQuickWriter As SilaQaidLineSqlWriter
+    Private _qaidQuickSaver As SilaQaidLineSaveCoordinator
+    Private _qaidQuickFirstLineCommitter As SilaQaidFirstLineCommitService
     Private _qaidQuickLoadVersion As Integer
     Private _qaidQuickFocusVersion As Integer
     Private _qaidQuickNoteEditor As BaseEdit
@@ -184,9 +184,9 @@ Partial Public Class FrmQaidMaly
     Private _qaidReminderReadRecorded As Boolean
     Private _qaidCopyBusy As Boolean
     Private _qaidCopyUnknown As Boolean
-    Private _qaidCopyPending As VelratoQaidBatchCommitResult
+    Private _qaidCopyPending As SilaQaidBatchCommitResult
     Private _qaidCopyPendingSource As String
-    Private _qaidCopyExpected As VelratoQaidBatchCommitResult
+    Private _qaidCopyExpected As SilaQaidBatchCommitResult
     ''' <summary>
     ''' Action fields are Nothing until assigned. Calling Invoke on Nothing throws
     ''' NullReferenceException, so test for Nothing before calling.
@@ -203,11 +203,11 @@ Partial Public Class FrmQaidMaly
     ''' </summary>
     Private _qaidOpeningSnapshot As DataSet
     Private _qaidOpeningLines As List(Of VelratoQaidLineDraft)
-    Private _qaidOpeningRequest As VelratoQaidFirstLineCommitRequest
+    Private _qaidOpeningRequest As SilaQaidFirstLineCommitRequest
     Private _qaidOpeningCurrencyMode As Boolean
     Private _qaidOpeningDefaultCurrency As Long
     Private _qaidOpeningDefaultCost As Long
-    Private _qaidCashSettlement As VelratoCashSettlementProposal
+    Private _qaidCashSettlement As SilaCashSettlementProposal
     Private _qaidCashSettlementSource As String
     Private _qaidHeaderIdentity As QaidHeaderIdentity
     Private _qaidStoredHeader As DataTable
@@ -216,13 +216,13 @@ Partial Public Class FrmQaidMaly
     Private _qaidLoadedAccessMode As VelratoQaidDocumentAccessMode
     Private _qaidSettlementBaseCurrency As Long
     Private _qaidSettlementSource As String
-    Private _qaidSettlementRequest As VelratoQaidFirstLineCommitRequest
+    Private _qaidSettlementRequest As SilaQaidFirstLineCommitRequest
     Private _qaidSettlementFirst As VelratoQaidLineDraft
     Private _qaidSettlementOffset As VelratoQaidLineDraft
     Private _qaidSettlementForeign As Decimal
     Private _qaidSettlementBase As Decimal
     Private _qaidSettlementTarget As Decimal
-    Private _qaidRevaluationKnown As VelratoQaidBatchCommitResult
+    Private _qaidRevaluationKnown As SilaQaidBatchCommitResult
     Private _qaidRevaluationSource As String
     Private _qaidRevaluationUnknown As Boolean
     ''' <summary>

@@ -176,8 +176,8 @@ Public Class FrmQuery
     ' ============================================================
     ' الطباعة
     ' ============================================================
-    Private Function BuildPrintFrame() As SilaReportFrameInfo
-        Dim Frame As New SilaReportFrameInfo()
+    Private Function BuildPrintFrame() As VelratoReportFrameInfo
+        Dim Frame As New VelratoReportFrameInfo()
         Frame.Title = "نتيجة نافذة الاستعلام"
         Frame.PrintedBy = Convert.ToString(UserCaption)
         Frame.PrintedAt = Now

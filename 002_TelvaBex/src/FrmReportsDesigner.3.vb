@@ -15,14 +15,14 @@ Imports System.Data.SqlClient
 Partial Public Class FrmReportsDesigner
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Private Function AttachDesignDataSource() As SilaReportDesignDataSource.DesignSource
-        Dim source As SilaReportDesignDataSource.DesignSource
+    Private Function AttachDesignDataSource() As VelratoReportDesignDataSource.DesignSource
+        Dim source As VelratoReportDesignDataSource.DesignSource
 
         ' Studio sessions take priority over the named-report cases below. Validation runs before
         ' the preview table is read, so a failure here aborts opening with no source attached.
         If StudioSaveHandler IsNot Nothing Then
             StudioValidateHandler.Invoke()
-            source = New SilaReportDesignDataSource.DesignSource() With {
+            source = New VelratoReportDesignDataSource.DesignSource() With {
                 .Table = StudioPreviewSource,
                 .HasRealRow = StudioPreviewSource IsNot Nothing AndAlso StudioPreviewSource.Rows.Count > 0,
                 .StatusText = "مصدر الاستوديو المصرح به وقت فتح المصمم؛ لا يُحفظ محتوى المستند داخل القالب."
@@ -30,7 +30,7 @@ Partial Public Class FrmReportsDesigner
         ElseIf String.Equals(RptName, "RptFinalAccountsStatement", StringComparison.Ordinal) AndAlso
                TypeOf Rpt.DataSource Is DataTable Then
             Dim statementSource = DirectCast(Rpt.DataSource, DataTable)
-            source = New SilaReportDesignDataSource.DesignSource() With {
+            source = New VelratoReportDesignDataSource.DesignSource() With {
                 .Table = statementSource,
                 .HasRealRow = statementSource.Rows.Count > 0,
                 .StatusText = "أعمدة القائمة المعروضة وقت فتح مصمم التقرير."
@@ -38,13 +38,13 @@ Partial Public Class FrmReportsDesigner
         ElseIf String.Equals(RptName, "RptFinancialVoucher", StringComparison.OrdinalIgnoreCase) AndAlso
                TypeOf Rpt.DataSource Is DataTable Then
             Dim voucherTable = DirectCast(Rpt.DataSource, DataTable)
-            source = New SilaReportDesignDataSource.DesignSource() With {
+            source = New VelratoReportDesignDataSource.DesignSource() With {
                 .Table = voucherTable,
                 .HasRealRow = voucherTable.Rows.Count > 0,
                 .StatusText = "أعمدة السند المحفوظ المفتوح (قراءة فقط)."
             }
         Else
-            source = SilaReportDesignDataSource.Build(RptName, DocumentType)
+            source = VelratoReportDesignDataSource.Build(RptName, DocumentType)
         End If
 
         ' _designTable is set only after the assignment succeeds, so ReattachDesignSource never
@@ -64,7 +64,7 @@ Partial Public Class FrmReportsDesigner
         Return source
     End Function
 
-    Private Sub LoadFieldGuide(source As SilaReportDesignDataSource.DesignSource)
+    Private Sub LoadFieldGuide(source As VelratoReportDesignDataSource.DesignSource)
         ' A report with no catalog entry gets an empty guide and a status naming the report,
         ' rather than columns from the source.
         If SilaReportFieldCatalog.FindReport(RptName) Is Nothing Then
@@ -72,7 +72,7 @@ Partial Public Class FrmReportsDesigner
             FieldGuide.SetStatus("لا يوجد دليل حقول لهذا التقرير (" & RptName & ").")
             Return
         End If
-        FieldGuide.LoadReport(RptName, SilaReportDesignDataSource.ColumnNames(source), source.StatusText)
+        FieldGuide.LoadReport(RptName, VelratoReportDesignDataSource.ColumnNames(source), source.StatusText)
     End Sub
     Private Sub FieldGuide_InsertRequested(entry As SilaReportFieldEntry) Handles FieldGuide.InsertRequested
         Dim outcome = SilaReportFieldInserter.InsertNew(ReportDesigner1.ActiveDesignPanel, entry)
@@ -351,7 +351,7 @@ Partial Public Class FrmReportsDesigner
         Using ms As New MemoryStream()
             ' Serializing happens before any row is removed, so a layout that fails to save leaves
             ' the stored row intact.
-            SilaReportDesignDataSource.SaveLayoutWithoutDesignSource(report, ms)
+            VelratoReportDesignDataSource.SaveLayoutWithoutDesignSource(report, ms)
             xmlBytes = ms.ToArray()
         End Using
         ' After this delete, the IF EXISTS below finds no row and the INSERT branch runs, so
@@ -416,7 +416,7 @@ Partial Public Class FrmReportsDesigner
                 Using fs As New FileStream(sfd.FileName, FileMode.Create, FileAccess.Write)
                     ' Writes the layout without the design-time preview source, the same way as
                     ' the database save, so exported files carry no preview data.
-                    SilaReportDesignDataSource.SaveLayoutWithoutDesignSource(activePanel.Report, fs)
+                    VelratoReportDesignDataSource.SaveLayoutWithoutDesignSource(activePanel.Report, fs)
                 End Using
                 XtraMessageBox.Show("تم حفظ تصميم التقرير في ملف XML بنجاح ✅", "تم", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End Using

@@ -29,7 +29,7 @@ Public Class FrmRfqCompare
     Private _dirty As Boolean
     Private _binding As Boolean
     ''' <summary>Orders created by <see cref="BtnGenerate_Click"/>.</summary>
-    Public ReadOnly Property CreatedOrders As New List(Of SilaOrderCreateResult)
+    Public ReadOnly Property CreatedOrders As New List(Of VelratoOrderCreateResult)
     ''' <summary>Name of the purchase-order book the orders were generated in.</summary>
     Public Property OrderBookName As String = String.Empty
     ' The buttons' designer tooltips, remembered so the disable reason can be
@@ -500,8 +500,8 @@ Public Class FrmRfqCompare
         Dim supplierCount As Integer = choices.Values.Distinct().Count()
         ' The purchase-order book: the only candidate book, or a pick-list
         ' when there are several.
-        Dim orderBooks As List(Of SilaOrderTargetBook)
-        Dim target As SilaOrderTargetBook
+        Dim orderBooks As List(Of VelratoOrderTargetBook)
+        Dim target As VelratoOrderTargetBook
         Try
             Using con As New SqlConnection(OBJ.SQLconn.ConnectionString)
                 con.Open()

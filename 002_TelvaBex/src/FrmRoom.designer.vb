@@ -38,7 +38,7 @@ Partial Class FrmRoom
         Me.BtnDelete = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnSave = New DevExpress.XtraEditors.SimpleButton()
         Me.SidePanelTop = New DevExpress.XtraEditors.SidePanel()
-        Me.SaveStatus = New VelratoSaveStatusBar()
+        Me.SaveStatus = New SilaSaveStatusBar()
         Me.GroupControl1 = New DevExpress.XtraEditors.GroupControl()
         Me.RoomStatus = New DevExpress.XtraEditors.ComboBoxEdit()
         Me.ItemID = New DevExpress.XtraEditors.TextEdit()

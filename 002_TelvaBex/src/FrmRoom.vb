@@ -15,7 +15,7 @@ Partial Public Class FrmRoom
     Private components As System.ComponentModel.IContainer
     Friend WithEvents BtnArsheef As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents ItemCurrID As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
     Private _fillGridVersion As Integer
     Private Const RoomGridAutoLayoutRowLimit As Integer = 300
     ''' <summary>

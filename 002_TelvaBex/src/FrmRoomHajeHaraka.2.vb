@@ -259,7 +259,7 @@ ORDER BY ItemID;
     End Sub
     Private Sub EnsureReportShell()
         If _shell Is Nothing Then
-            _shell = New VelratoReportShellBinder(Me, ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary, ReportFilterDrawer, BtnReportFilters, BtnPinReportFilters, ReportDrawerLayout, ReportFilterLayout, BtnSearch, PanelControl1, BtnReportMore, ReportCommandsMenu, AddressOf SyncReportCommands, Nothing)
+            _shell = New SilaReportShellBinder(Me, ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary, ReportFilterDrawer, BtnReportFilters, BtnPinReportFilters, ReportDrawerLayout, ReportFilterLayout, BtnSearch, PanelControl1, BtnReportMore, ReportCommandsMenu, AddressOf SyncReportCommands, Nothing)
             _shell.CommitOnBind(GridControl1)
         End If
     End Sub

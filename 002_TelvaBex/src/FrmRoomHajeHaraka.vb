@@ -25,7 +25,7 @@ Partial Public Class FrmRoomHajeHaraka
     ''' including 0.
     ''' </summary>
     Private _selectedItemCategoryID As Long?
-    Private _shell As VelratoReportShellBinder
+    Private _shell As SilaReportShellBinder
 
     ''' <summary>
     ''' InitializeComponent creates every control declared above. Any member that reads them before

@@ -97,8 +97,8 @@ Partial Public Class FrmScanner
             selectedRevisions(original.IDNumber) = draft.Request
             pendingRevisions.Remove(original.IDNumber)
             notice = "حُفظ الإصدار الجديد — " & draft.Description
-            Dim reloaded As New VelratoArchiveEntry With {.IDNumber = original.IDNumber, .FileName = draft.Name, .LocalPath = draft.Path}
-            Dim prepareList As New List(Of VelratoArchiveEntry) From {reloaded}
+            Dim reloaded As New SilaArchiveEntry With {.IDNumber = original.IDNumber, .FileName = draft.Name, .LocalPath = draft.Path}
+            Dim prepareList As New List(Of SilaArchiveEntry) From {reloaded}
             Using prepareDialog As New FrmArchivePrepareBatch(prepareList)
                 If prepareDialog.ShowDialog(Me) = DialogResult.OK Then Await QueuePreparationAsync(reloaded, draft.Request)
             End Using

@@ -88,7 +88,7 @@ Partial Public Class FrmScanner
 
     Private Async Sub GroupSelected(sender As Object, e As DevExpress.XtraTreeList.FocusedNodeChangedEventArgs) Handles GroupList.FocusedNodeChanged
         If updatingGroups OrElse disposedArchive OrElse Disposing Then Return
-        Dim entry = TryCast(e.Node?.Tag, VelratoArchiveEntry)
+        Dim entry = TryCast(e.Node?.Tag, SilaArchiveEntry)
         ' A document node selects its own group, and a folder node's Tag is the group name.
         selectedGroup = If(entry IsNot Nothing, VelratoArchiveGroups.Normalize(entry.FileGroup), TryCast(e.Node?.Tag, String))
         BtnGroupChild.Enabled = BtnGroupNew.Enabled AndAlso Not String.IsNullOrEmpty(selectedGroup)

@@ -10,7 +10,7 @@ Partial Public Class FrmScanner
     ''' إلى مجموعة. تُعرض أخطاء الخادوم للمستخدم، ويُحدَّث الأرشيف بعد أي خطأ للتحقق من نتيجة العملية.
     ''' </summary>
     Private Async Function ChangeGroupsAsync(action As String, name As String, replacement As String,
-                                             chosen As List(Of VelratoArchiveEntry)) As Task
+                                             chosen As List(Of SilaArchiveEntry)) As Task
         If busy OrElse scanning Then Exit Function
         Dim failed As Boolean
         Try

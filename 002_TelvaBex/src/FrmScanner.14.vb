@@ -63,7 +63,7 @@ Partial Public Class FrmScanner
         End Try
         ' This sits outside Try/Finally, so the preview runs after busy is cleared. It is skipped
         ' when the refresh throws.
-        Await PreviewAsync(If(GroupList.FocusedNode Is Nothing, Nothing, TryCast(GroupList.FocusedNode.Tag, VelratoArchiveEntry)))
+        Await PreviewAsync(If(GroupList.FocusedNode Is Nothing, Nothing, TryCast(GroupList.FocusedNode.Tag, SilaArchiveEntry)))
     End Function
     Private Async Sub ArchiveDragDrop(sender As Object, e As DragEventArgs)
         ' Drags that start inside the form are ignored so they don't import entries that are

@@ -22,7 +22,7 @@ Partial Public Class FrmScanner
         Return Await SaveEntriesAsync(entries.Where(Function(x) x.IDNumber = 0).ToList())
     End Function
 
-    Private Async Function SaveEntriesAsync(chosen As List(Of VelratoArchiveEntry)) As Task(Of Boolean)
+    Private Async Function SaveEntriesAsync(chosen As List(Of SilaArchiveEntry)) As Task(Of Boolean)
         ' Returning here blocks a second save from starting while one is running or a scan is
         ' active.
         If busy OrElse scanning Then Return False

@@ -28,11 +28,11 @@ Partial Public Class FrmScanner
                 Next
             End If
             If sender Is BtnOpen Then
-                Process.Start(New ProcessStartInfo(VelratoArchiveStaging.ExportForShell(stagedPaths(0))) With {.UseShellExecute = True})
+                Process.Start(New ProcessStartInfo(SilaArchiveStaging.ExportForShell(stagedPaths(0))) With {.UseShellExecute = True})
             ElseIf sender Is BtnCopy Then
                 Dim shellItems = New StringCollection()
                 For Each path In stagedPaths
-                    shellItems.Add(VelratoArchiveStaging.ExportForShell(path))
+                    shellItems.Add(SilaArchiveStaging.ExportForShell(path))
                 Next
                 Dim data As New DataObject()
                 data.SetFileDropList(shellItems)
@@ -93,7 +93,7 @@ Partial Public Class FrmScanner
         If retryExport Then BtnExport.PerformClick()
     End Sub
 
-    Private Async Function PreviewAsync(entry As VelratoArchiveEntry) As Task
+    Private Async Function PreviewAsync(entry As SilaArchiveEntry) As Task
         ' Each call takes a new version number. After every Await, a load whose number is no
         ' longer current stops, so only the latest selection draws the preview.
         previewVersion += 1

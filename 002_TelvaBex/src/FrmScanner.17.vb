@@ -139,7 +139,7 @@ Partial Public Class FrmScanner
         End If
         Try
             Dim activeStore = If(centerStore, SilaArchiveCenterRuntime.CreateStore)
-            Dim activeReference = If(centerReference, New SilaArchiveFileRef With {.Storage = archiveStore.StorageKind, .DocumentID = TempDocumentID, .DocumentType = TempDocumentType, .SourceKey = ArchiveSourceKey})
+            Dim activeReference = If(centerReference, New VelratoArchiveFileRef With {.Storage = archiveStore.StorageKind, .DocumentID = TempDocumentID, .DocumentType = TempDocumentType, .SourceKey = ArchiveSourceKey})
             Await Task.Run(Sub()
                                Dim _item = activeStore.Item(activeReference)
                                ' Recording is allowed only when the user holds Delete access on

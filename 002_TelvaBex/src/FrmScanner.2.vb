@@ -17,7 +17,7 @@ Partial Public Class FrmScanner
     Private Function HasSavedRecordContext() As Boolean
         Return archiveStore IsNot Nothing AndAlso
                TempDocumentID > 0 AndAlso
-               (TempDocumentType > 0 OrElse (archiveStore.StorageKind = VelratoArchiveStorageKind.ServiceRecord AndAlso TempDocumentType = (-2147483000)))
+               (TempDocumentType > 0 OrElse (archiveStore.StorageKind = SilaArchiveStorageKind.ServiceRecord AndAlso TempDocumentType = (-2147483000)))
     End Function
 
     Private Sub ChooseBatchPreparation()
@@ -67,10 +67,10 @@ Partial Public Class FrmScanner
         End If
         If store Is Nothing OrElse reference Is Nothing Then Throw New ArgumentNullException("Archive context")
 
-        If reference.Storage = VelratoArchiveStorageKind.General Then
+        If reference.Storage = SilaArchiveStorageKind.General Then
             ' The General reference is replaced by the copy re-read at View level, so ServiceID,
             ' SourceKey and DocumentID below come from the stored file.
-            reference = store.ReadFile(reference, VelratoArchiveFolderRights.View)
+            reference = store.ReadFile(reference, SilaArchiveFolderRights.View)
             If reference.ServiceID <> Guid.Empty Then
                 ConfigureService(MedicalServiceExecutionService.LoadContext(store.ConnectionString, reference.ServiceID, store.UserID), False)
             End If
@@ -84,26 +84,26 @@ Partial Public Class FrmScanner
         centerPreviewOnly = previewOnly
         ' The source key is adopted only when it matches a registered definition, ignoring case;
         ' otherwise ArchiveSourceKey keeps its earlier value.
-        If reference.Storage = VelratoArchiveStorageKind.General AndAlso
+        If reference.Storage = SilaArchiveStorageKind.General AndAlso
            VelratoArchiveSourceRegistry.Definitions().Any(Function(item) String.Equals(item.Key, reference.SourceKey, StringComparison.OrdinalIgnoreCase)) Then
             ArchiveSourceKey = reference.SourceKey
         End If
 
-        If reference.Storage = VelratoArchiveStorageKind.General Then
+        If reference.Storage = SilaArchiveStorageKind.General Then
             centerRights = store.EffectiveFolderRights(reference.DocumentID)
         Else
             ' A non-General reference probes for edit access. When that read fails, the rights
             ' fall back to view plus export, which hides add, edit and delete.
             Try
-                store.ReadFile(reference, VelratoArchiveFolderRights.Edit)
+                store.ReadFile(reference, SilaArchiveFolderRights.Edit)
             Catch
-                centerRights = VelratoArchiveFolderRights.View Or VelratoArchiveFolderRights.Export
+                centerRights = SilaArchiveFolderRights.View Or SilaArchiveFolderRights.Export
             End Try
         End If
 
         TempDocumentID = reference.DocumentID
         TempDocumentType = reference.DocumentType
-        TempLblTitel = If(reference.Storage = VelratoArchiveStorageKind.General, "الأرشيف العام", $"{reference.SourceName} / {reference.SheetName}")
+        TempLblTitel = If(reference.Storage = SilaArchiveStorageKind.General, "الأرشيف العام", $"{reference.SourceName} / {reference.SheetName}")
         ' Preselects the referenced revision for this file ID.
         If reference.FileID > 0 Then selectedRevisions(reference.FileID) = reference.RevisionID
         ' The preview layout is applied after the reference fields are set.
@@ -128,9 +128,9 @@ Partial Public Class FrmScanner
     Private Sub ApplyCenterAvailability()
         If centerStore Is Nothing Then Return
 
-        Dim canAdd = (centerRights And VelratoArchiveFolderRights.Add) <> 0
-        Dim canEdit = (centerRights And VelratoArchiveFolderRights.Edit) <> 0
-        Dim canExport = (centerRights And VelratoArchiveFolderRights.Export) <> 0
+        Dim canAdd = (centerRights And SilaArchiveFolderRights.Add) <> 0
+        Dim canEdit = (centerRights And SilaArchiveFolderRights.Edit) <> 0
+        Dim canExport = (centerRights And SilaArchiveFolderRights.Export) <> 0
         ' Adding stays hidden in preview mode even with Add rights; the export buttons do not
         ' depend on preview mode.
         For Each button In {BtnRecordAudio, BtnAttachment, BtnPaste, BtnScanMulti, BtnVelratoScanner, BtnSave}
@@ -140,11 +140,11 @@ Partial Public Class FrmScanner
             button.Visible = canExport
         Next
         WorkspaceEdit.Visible = canEdit
-        MenuDelete.Visibility = If((centerRights And VelratoArchiveFolderRights.Delete) <> 0, BarItemVisibility.Always, BarItemVisibility.Never)
+        MenuDelete.Visibility = If((centerRights And SilaArchiveFolderRights.Delete) <> 0, BarItemVisibility.Always, BarItemVisibility.Never)
         MenuDeleteAll.Visibility = MenuDelete.Visibility
 
         ' General storage never shows group commands, whatever the rights.
-        If centerReference.Storage = VelratoArchiveStorageKind.General Then
+        If centerReference.Storage = SilaArchiveStorageKind.General Then
             BtnGroupNew.Visible = False
             BtnGroupChild.Visible = False
             BtnGroupRename.Visible = False
@@ -165,7 +165,7 @@ Partial Public Class FrmScanner
         End Using
     End Sub
 
-    Private Function FilterCenterFiles(rows As List(Of VelratoArchiveEntry)) As List(Of VelratoArchiveEntry)
+    Private Function FilterCenterFiles(rows As List(Of SilaArchiveEntry)) As List(Of SilaArchiveEntry)
         ' Without a center store the same list instance is returned; otherwise a new list holds
         ' only the files the reference allows.
         If centerStore Is Nothing Then Return rows
@@ -180,8 +180,8 @@ Partial Public Class FrmScanner
             HasSavedRecordContext() AndAlso
             Not IsDocumentDon AndAlso
             Not serviceArchiveEnabled AndAlso
-            archiveStore.StorageKind <> VelratoArchiveStorageKind.ServiceRecord AndAlso
-            (centerStore Is Nothing OrElse ((centerRights And VelratoArchiveFolderRights.Add) <> 0 AndAlso Not centerPreviewOnly))
+            archiveStore.StorageKind <> SilaArchiveStorageKind.ServiceRecord AndAlso
+            (centerStore Is Nothing OrElse ((centerRights And SilaArchiveFolderRights.Add) <> 0 AndAlso Not centerPreviewOnly))
         ' Enabled can only be True while the button is visible; write alone never enables it.
         BtnPhoneUpload.Enabled = BtnPhoneUpload.Visible AndAlso write
     End Sub
@@ -213,7 +213,7 @@ Partial Public Class FrmScanner
         AddHandler workspaceClickTimer.Tick, AddressOf WorkspaceSingleClick
         ' GetRow can yield Nothing through TryCast, so the thumbnail loader receives Nothing for
         ' rows that are not folder items.
-        AddHandler FolderView.CustomDrawItem, Sub(sender, e) LoadFolderThumbnail(TryCast(FolderView.GetRow(e.RowHandle), VelratoArchiveFolderItem))
+        AddHandler FolderView.CustomDrawItem, Sub(sender, e) LoadFolderThumbnail(TryCast(FolderView.GetRow(e.RowHandle), SilaArchiveFolderItem))
         AddHandler FolderView.ItemClick, Sub(sender, e)
                                              ' Clicks on the checkbox or with a modifier key are
                                              ' left to the grid's own selection handling instead
@@ -221,14 +221,14 @@ Partial Public Class FrmScanner
                                              If e.MouseInfo.Button = MouseButtons.Left AndAlso
                                                 Not e.ItemInfo.CheckBoxBounds.Contains(e.MouseInfo.Location) AndAlso
                                                 ModifierKeys = Keys.None Then
-                                                 QueueWorkspaceClick(TryCast(FolderView.GetFocusedRow(), VelratoArchiveFolderItem))
+                                                 QueueWorkspaceClick(TryCast(FolderView.GetFocusedRow(), SilaArchiveFolderItem))
                                              End If
                                          End Sub
         AddHandler FolderView.ItemDoubleClick, Sub(sender, e)
                                                    If e.MouseInfo.Button = MouseButtons.Left AndAlso
                                                       Not e.ItemInfo.CheckBoxBounds.Contains(e.MouseInfo.Location) AndAlso
                                                       ModifierKeys = Keys.None Then
-                                                       OpenWorkspaceItem(TryCast(FolderView.GetFocusedRow(), VelratoArchiveFolderItem), True)
+                                                       OpenWorkspaceItem(TryCast(FolderView.GetFocusedRow(), SilaArchiveFolderItem), True)
                                                    End If
                                                End Sub
         AddHandler FolderDetails.RowClick, Sub(sender, e)
@@ -239,9 +239,9 @@ Partial Public Class FrmScanner
                                                    ' RowClick with Clicks = 2, not through a separate
                                                    ' event.
                                                    If e.Clicks = 2 Then
-                                                       OpenWorkspaceItem(TryCast(FolderDetails.GetRow(e.RowHandle), VelratoArchiveFolderItem), True)
+                                                       OpenWorkspaceItem(TryCast(FolderDetails.GetRow(e.RowHandle), SilaArchiveFolderItem), True)
                                                    Else
-                                                       QueueWorkspaceClick(TryCast(FolderDetails.GetRow(e.RowHandle), VelratoArchiveFolderItem))
+                                                       QueueWorkspaceClick(TryCast(FolderDetails.GetRow(e.RowHandle), SilaArchiveFolderItem))
                                                    End If
                                                End If
                                            End Sub
@@ -257,7 +257,7 @@ Partial Public Class FrmScanner
                                                          Else
                                                              FolderView.UnselectRow(e.RowHandle)
                                                          End If
-                                                         Dim item = TryCast(FolderView.GetRow(e.RowHandle), VelratoArchiveFolderItem)
+                                                         Dim item = TryCast(FolderView.GetRow(e.RowHandle), SilaArchiveFolderItem)
                                                          ' Only file rows that have a tree node are mirrored;
                                                          ' folder rows have no Entry.
                                                          If item IsNot Nothing AndAlso item.Entry IsNot Nothing AndAlso fileNodes.ContainsKey(item.Entry) Then
@@ -273,7 +273,7 @@ Partial Public Class FrmScanner
         ' A grid selection replaces any node selection made in the tree.
         GroupList.Selection.Clear()
         Dim selected = view.GetSelectedRows() _
-            .Select(Function(rowHandle) TryCast(view.GetRow(rowHandle), VelratoArchiveFolderItem)) _
+            .Select(Function(rowHandle) TryCast(view.GetRow(rowHandle), SilaArchiveFolderItem)) _
             .Where(Function(item) item IsNot Nothing AndAlso item.Entry IsNot Nothing) _
             .Select(Function(item) item.Entry) _
             .ToList()
@@ -288,7 +288,7 @@ Partial Public Class FrmScanner
         UpdatePreviewCommands()
     End Sub
 
-    Private Sub QueueWorkspaceClick(item As VelratoArchiveFolderItem)
+    Private Sub QueueWorkspaceClick(item As SilaArchiveFolderItem)
         pendingWorkspaceItem = item
         ' Stop then Start restarts the interval, so only the last click in a burst is acted on. A
         ' double click can then open the item first.

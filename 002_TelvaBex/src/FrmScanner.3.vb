@@ -45,18 +45,18 @@ Partial Public Class FrmScanner
             ' path. The unclassified folder lists no subfolders.
             If folder IsNot Nothing AndAlso folder = "" Then visibleGroups.Clear()
             If folder Is Nothing Then
-                folderItems.Add(New VelratoArchiveFolderItem With {.Name = "بدون مجلد", .Folder = "", .IsFolder = True, .Description = ("ملفات غير مصنفة"), .Thumbnail = DevExpress.Utils.Svg.SvgBitmap.Create(GroupIcons(0)).Render(New Size(96, 96), Nothing, DevExpress.Utils.DefaultBoolean.Default, DevExpress.Utils.DefaultBoolean.Default)})
+                folderItems.Add(New SilaArchiveFolderItem With {.Name = "بدون مجلد", .Folder = "", .IsFolder = True, .Description = ("ملفات غير مصنفة"), .Thumbnail = DevExpress.Utils.Svg.SvgBitmap.Create(GroupIcons(0)).Render(New Size(96, 96), Nothing, DevExpress.Utils.DefaultBoolean.Default, DevExpress.Utils.DefaultBoolean.Default)})
             End If
             For Each groupName In visibleGroups
                 ' While a search is typed, only groups whose tree node is visible are listed.
                 ' Groups with no node always show. The name is the last path segment, e.g. "A / B
                 ' / C" gives "C".
-                If GroupSearch.Text.Trim().Length <= 0 OrElse Not groupNodes.ContainsKey(groupName) OrElse groupNodes(groupName).Visible Then folderItems.Add(New VelratoArchiveFolderItem With {.Name = groupName.Split(New String() {" / "}, StringSplitOptions.None).Last(), .Folder = groupName, .IsFolder = True, .Description = ("مجلد"), .Thumbnail = DevExpress.Utils.Svg.SvgBitmap.Create(GroupIcons(0)).Render(New Size(96, 96), Nothing, DevExpress.Utils.DefaultBoolean.Default, DevExpress.Utils.DefaultBoolean.Default)})
+                If GroupSearch.Text.Trim().Length <= 0 OrElse Not groupNodes.ContainsKey(groupName) OrElse groupNodes(groupName).Visible Then folderItems.Add(New SilaArchiveFolderItem With {.Name = groupName.Split(New String() {" / "}, StringSplitOptions.None).Last(), .Folder = groupName, .IsFolder = True, .Description = ("مجلد"), .Thumbnail = DevExpress.Utils.Svg.SvgBitmap.Create(GroupIcons(0)).Render(New Size(96, 96), Nothing, DevExpress.Utils.DefaultBoolean.Default, DevExpress.Utils.DefaultBoolean.Default)})
             Next
             If folder IsNot Nothing Then
                 ' Files are listed only inside a folder, never at the root, newest first.
                 For Each archiveItem In entries.Where(Function(y) ArchiveMatch(y, folder)).OrderByDescending(Function(x) x.SavedAt)
-                    If GroupSearch.Text.Trim().Length <= 0 OrElse Not fileNodes.ContainsKey(archiveItem) OrElse fileNodes(archiveItem).Visible Then folderItems.Add(New VelratoArchiveFolderItem With {.Name = archiveItem.FileName, .Description = archiveItem.FileType & " • " & archiveItem.Status, .Entry = archiveItem, .Folder = folder, .SavedAt = archiveItem.SavedAt, .Thumbnail = FolderTypeIcon(archiveItem.FileType), .Checked = fileNodes.ContainsKey(archiveItem) AndAlso fileNodes(archiveItem).Checked})
+                    If GroupSearch.Text.Trim().Length <= 0 OrElse Not fileNodes.ContainsKey(archiveItem) OrElse fileNodes(archiveItem).Visible Then folderItems.Add(New SilaArchiveFolderItem With {.Name = archiveItem.FileName, .Description = archiveItem.FileType & " • " & archiveItem.Status, .Entry = archiveItem, .Folder = folder, .SavedAt = archiveItem.SavedAt, .Thumbnail = FolderTypeIcon(archiveItem.FileType), .Checked = fileNodes.ContainsKey(archiveItem) AndAlso fileNodes(archiveItem).Checked})
                 Next
             End If
             folderItems.RaiseListChangedEvents = True
@@ -203,7 +203,7 @@ Partial Public Class FrmScanner
         If Not CanWrite() OrElse busy OrElse scanning Then Return
         Dim p = FolderGrid.PointToClient(New Point(e.X, e.Y))
         Dim hit = If(FolderGrid.MainView Is FolderView, CType(FolderView.CalcHitInfo(p).RowHandle, Integer), FolderDetails.CalcHitInfo(p).RowHandle)
-        Dim item = TryCast(CType(FolderGrid.MainView, ColumnView).GetRow(hit), VelratoArchiveFolderItem)
+        Dim item = TryCast(CType(FolderGrid.MainView, ColumnView).GetRow(hit), SilaArchiveFolderItem)
         ' Hovering also sets the target group: the folder under the pointer, or the folder being
         ' shown.
         selectedGroup = If(item IsNot Nothing AndAlso item.IsFolder, item.Folder, browseFolder)
@@ -217,7 +217,7 @@ Partial Public Class FrmScanner
         ' The key is consumed so the grid does not also act on Enter.
         e.Handled = True
         e.SuppressKeyPress = True
-        OpenWorkspaceItem(TryCast(CType(FolderGrid.MainView, ColumnView).GetFocusedRow(), VelratoArchiveFolderItem), True)
+        OpenWorkspaceItem(TryCast(CType(FolderGrid.MainView, ColumnView).GetFocusedRow(), SilaArchiveFolderItem), True)
     End Sub
 
     Private Sub RememberNoteDraft()
@@ -248,7 +248,7 @@ Partial Public Class FrmScanner
             If serviceClosed AndAlso action = "Comment" Then
                 ' A comment on a closed service needs the addendum right and returns here,
                 ' skipping the ordinary comment check.
-                If VelratoArchiveReviewStore.HasPermission(c, tx, actor, "ChArchiveAddendum") Then Return
+                If SilaArchiveReviewStore.HasPermission(c, tx, actor, "ChArchiveAddendum") Then Return
                 Throw New UnauthorizedAccessException("لا تملك صلاحية التعقيب على الخدمة المغلقة.")
             End If
         Else
@@ -259,10 +259,10 @@ Partial Public Class FrmScanner
         ' Edit and Moderate have their own rights. Any other non-read action falls back to the
         ' comment right.
         Dim permission = If(action = "Edit", "ChArchiveEdit", If(action = "Moderate", "ChArchiveModerate", "ChArchiveComment"))
-        If Not VelratoArchiveReviewStore.HasPermission(c, tx, actor, permission) Then Throw New UnauthorizedAccessException("لا تملك صلاحية هذا الإجراء في الأرشيف.")
+        If Not SilaArchiveReviewStore.HasPermission(c, tx, actor, permission) Then Throw New UnauthorizedAccessException("لا تملك صلاحية هذا الإجراء في الأرشيف.")
     End Sub
 
-    Private Function Materialize(entry As VelratoArchiveEntry) As String
+    Private Function Materialize(entry As SilaArchiveEntry) As String
         Dim revision As Guid
         If Not reviewReady OrElse entry.IDNumber <= 0 Then Return MaterializeOriginal(entry)
         Dim revisions = reviewStore.ReadRevisions(entry.IDNumber)
@@ -325,14 +325,14 @@ Partial Public Class FrmScanner
         End If
     End Sub
 
-    Private Function RevisionChoice(entry As VelratoArchiveEntry, rows As DataTable) As Guid
+    Private Function RevisionChoice(entry As SilaArchiveEntry, rows As DataTable) As Guid
         Dim revision As Guid
         ' Same choice rule as Materialize.
         If Not selectedRevisions.TryGetValue(entry.IDNumber, revision) Then revision = If(rows.Rows.Count = 0, Guid.Empty, CType(rows.Rows(0)("RevisionID"), Guid))
         Return revision
     End Function
 
-    Private Function ResolveRevision(entry As VelratoArchiveEntry, revision As Guid, rows As DataTable, ByRef recipe As String) As String
+    Private Function ResolveRevision(entry As SilaArchiveEntry, revision As Guid, rows As DataTable, ByRef recipe As String) As String
         recipe = ""
         If revision = Guid.Empty Then Return MaterializeOriginal(entry)
         ' A revision missing from rows makes First throw. Each call writes a new staging file,

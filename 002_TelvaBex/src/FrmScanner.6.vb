@@ -15,9 +15,9 @@ Partial Public Class FrmScanner
             ' Focus, checks, selection and expansion are read before the nodes are cleared,
             ' because the rebuild replaces every node and the entries are then used to find the
             ' new ones.
-            Dim focusedEntry = TryCast(If(GroupList.FocusedNode Is Nothing, Nothing, GroupList.FocusedNode.Tag), VelratoArchiveEntry)
+            Dim focusedEntry = TryCast(If(GroupList.FocusedNode Is Nothing, Nothing, GroupList.FocusedNode.Tag), SilaArchiveEntry)
             Dim checkedEntries = fileNodes.Where(Function(x) x.Value.Checked).Select(Function(x) x.Key).ToList()
-            Dim selectedEntries = GroupList.Selection.Cast(Of TreeListNode)().Select(Function(x) TryCast(x.Tag, VelratoArchiveEntry)).Where(Function(x) x IsNot Nothing).ToList()
+            Dim selectedEntries = GroupList.Selection.Cast(Of TreeListNode)().Select(Function(x) TryCast(x.Tag, SilaArchiveEntry)).Where(Function(x) x IsNot Nothing).ToList()
             Dim expandedGroups = groupNodes.Where(Function(x) x.Value.Expanded).Select(Function(x) x.Key).ToList()
             GroupList.Nodes.Clear()
             groupNodes.Clear()
@@ -89,11 +89,11 @@ Partial Public Class FrmScanner
     End Sub
     Private Sub TreeNodeHeight(sender As Object, e As CalcNodeHeightEventArgs) Handles GroupList.CalcNodeHeight
         ' File rows get a taller card height than folder rows.
-        e.NodeHeight = Math.Max(e.NodeHeight, GroupList.RowHeight + If(TypeOf e.Node.Tag Is VelratoArchiveEntry, 12, 0))
+        e.NodeHeight = Math.Max(e.NodeHeight, GroupList.RowHeight + If(TypeOf e.Node.Tag Is SilaArchiveEntry, 12, 0))
     End Sub
     Private Sub TreeNodeStyle(sender As Object, e As GetCustomNodeCellStyleEventArgs) Handles GroupList.NodeCellStyle
         ' Folder rows are shown in bold.
-        If Not TypeOf e.Node.Tag Is VelratoArchiveEntry Then e.Appearance.FontStyleDelta = Drawing.FontStyle.Bold
+        If Not TypeOf e.Node.Tag Is SilaArchiveEntry Then e.Appearance.FontStyleDelta = Drawing.FontStyle.Bold
     End Sub
     Private Sub TreeChecked(sender As Object, e As NodeEventArgs) Handles GroupList.AfterCheckNode
         If updatingGroups Then Return
@@ -131,7 +131,7 @@ Partial Public Class FrmScanner
     Private Function FilterFolderNodes(node As TreeListNode, query As String) As Boolean
         ' File nodes report the visibility set in the file pass, so a folder stays visible when
         ' any file below it matched.
-        If TypeOf node.Tag Is VelratoArchiveEntry Then Return node.Visible
+        If TypeOf node.Tag Is SilaArchiveEntry Then Return node.Visible
         Dim match As Boolean = Convert.ToString(node.Tag).IndexOf(query, StringComparison.CurrentCultureIgnoreCase) >= 0
         For Each child As TreeListNode In node.Nodes
             If FilterFolderNodes(child, query) Then match = True
@@ -156,7 +156,7 @@ Partial Public Class FrmScanner
         End If
         If FolderGrid.Visible Then ShowArchiveFolder(browseFolder, False)
     End Sub
-    Private Sub FocusArchiveEntry(entry As VelratoArchiveEntry)
+    Private Sub FocusArchiveEntry(entry As SilaArchiveEntry)
         If entry IsNot Nothing AndAlso fileNodes.ContainsKey(entry) Then
             ' Clearing the search raises EditValueChanged, which shows the hidden file again
             ' before it is focused.
@@ -166,7 +166,7 @@ Partial Public Class FrmScanner
         End If
     End Sub
     Private Sub NavigateTreeFile(delta As Integer)
-        Dim files As New List(Of VelratoArchiveEntry)
+        Dim files As New List(Of SilaArchiveEntry)
         CollectTreeFiles(archiveNode, files)
         If files.Count = 0 Then Return
         Dim current = files.IndexOf(currentEntry)
@@ -175,10 +175,10 @@ Partial Public Class FrmScanner
         If current < 0 Then current = 0 Else current += delta
         FocusArchiveEntry(files(Math.Max(0, Math.Min(files.Count - 1, current))))
     End Sub
-    Private Sub CollectTreeFiles(node As TreeListNode, result As List(Of VelratoArchiveEntry))
+    Private Sub CollectTreeFiles(node As TreeListNode, result As List(Of SilaArchiveEntry))
         ' Hidden subtrees are skipped, so navigation follows the search filter and tree order.
         If node Is Nothing OrElse Not node.Visible Then Return
-        Dim entry = TryCast(node.Tag, VelratoArchiveEntry)
+        Dim entry = TryCast(node.Tag, SilaArchiveEntry)
         If entry IsNot Nothing Then result.Add(entry)
         For Each child As TreeListNode In node.Nodes
             CollectTreeFiles(child, result)
@@ -218,7 +218,7 @@ Partial Public Class FrmScanner
         Loop
         Return result
     End Function
-    Private Sub PersistGroupChange(action As String, name As String, replacement As String, chosen As IList(Of VelratoArchiveEntry))
+    Private Sub PersistGroupChange(action As String, name As String, replacement As String, chosen As IList(Of SilaArchiveEntry))
         If serviceArchiveEnabled Then
             MedicalServiceExecutionService.ChangeArchiveGroup(scopedService, MedicalClinicalSql.UserNo(), action, name, replacement, chosen)
         Else

@@ -395,7 +395,7 @@ Partial Public Class FrmScanner
             ' Without a center context, a new store and a reference to the temporary document are
             ' used. ServiceID is Guid.Empty when no service is in scope.
             Dim store = If(centerStore, SilaArchiveCenterRuntime.CreateStore())
-            Dim reference = If(centerReference, New SilaArchiveFileRef() With {
+            Dim reference = If(centerReference, New VelratoArchiveFileRef() With {
                     .Storage = CType(archiveStore.StorageKind, SilaArchiveStorageKind),
                     .DocumentID = TempDocumentID,
                     .DocumentType = TempDocumentType,

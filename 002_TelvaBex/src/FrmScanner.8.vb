@@ -17,7 +17,7 @@ Imports System.Net.Mail
 Partial Public Class FrmScanner
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Friend Shared Async Function QueuePreparationCoreAsync(ByVal entry As SilaArchiveEntry, ByVal store As SilaArchiveCenterStore, ByVal storage As SilaArchiveStorageKind, Optional ByVal revision As Guid = Nothing) As Task
+    Friend Shared Async Function QueuePreparationCoreAsync(ByVal entry As SilaArchiveEntry, ByVal store As VelratoArchiveCenterStore, ByVal storage As SilaArchiveStorageKind, Optional ByVal revision As Guid = Nothing) As Task
         Await SilaArchivePreparation.QueueAsync(entry, store, storage, revision)
     End Function
 

@@ -37,7 +37,7 @@ Partial Public Class FrmScanner
         ' The hit test uses the mouse-down position, so the drag starts from the node that was
         ' pressed.
         Dim hit = GroupList.CalcHitInfo(dragStart)
-        If hit.Node Is Nothing OrElse Not TypeOf hit.Node.Tag Is VelratoArchiveEntry Then Return
+        If hit.Node Is Nothing OrElse Not TypeOf hit.Node.Tag Is SilaArchiveEntry Then Return
         dragEntries = SelectedEntries()
         If dragEntries.Count = 0 Then Return
         Try
@@ -50,12 +50,12 @@ Partial Public Class FrmScanner
     End Sub
 #End Region
 
-    Private centerRights As VelratoArchiveFolderRights = VelratoArchiveFolderRights.All
-    Private ReadOnly folderItems As New BindingList(Of VelratoArchiveFolderItem)
+    Private centerRights As SilaArchiveFolderRights = SilaArchiveFolderRights.All
+    Private ReadOnly folderItems As New BindingList(Of SilaArchiveFolderItem)
     Private ReadOnly folderBack As New Stack(Of String), folderForward As New Stack(Of String)
-    Private ReadOnly loadingThumbnails As New HashSet(Of VelratoArchiveFolderItem)
+    Private ReadOnly loadingThumbnails As New HashSet(Of SilaArchiveFolderItem)
     Private ReadOnly folderTypeImages As New Dictionary(Of String, Image)(StringComparer.OrdinalIgnoreCase)
-    Private ReadOnly thumbnailCache As New Queue(Of VelratoArchiveFolderItem)
+    Private ReadOnly thumbnailCache As New Queue(Of SilaArchiveFolderItem)
     Private ReadOnly thumbnailGate As New Threading.SemaphoreSlim(1, 1)
     ''' <summary>
     ''' The timer interval equals the system double-click time.
@@ -72,7 +72,7 @@ Partial Public Class FrmScanner
     Private groupNames As New List(Of String)
     Private groupParents As New Dictionary(Of String, String)(StringComparer.Ordinal)
     Private groupNodes As New Dictionary(Of String, TreeListNode)(StringComparer.Ordinal)
-    Private fileNodes As New Dictionary(Of VelratoArchiveEntry, TreeListNode)
+    Private fileNodes As New Dictionary(Of SilaArchiveEntry, TreeListNode)
     Private fileIconIndexes As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
 
     Public Property TempDocumentID As Long
@@ -86,8 +86,8 @@ Partial Public Class FrmScanner
             Return _SavedServiceFiles
         End Get
     End Property
-    Private staging As New VelratoArchiveStaging
-    Private entries As New BindingList(Of VelratoArchiveEntry)
+    Private staging As New SilaArchiveStaging
+    Private entries As New BindingList(Of SilaArchiveEntry)
     Private previewGate As New Threading.SemaphoreSlim(1, 1)
     Public Property IsDocumentDon As Boolean
     Public Property CheckQRCode As Boolean
@@ -165,13 +165,13 @@ Partial Public Class FrmScanner
         ApplyPhoneUploadAvailability(writable)
     End Sub
 
-    Private Function ReadEntries() As List(Of VelratoArchiveEntry)
+    Private Function ReadEntries() As List(Of SilaArchiveEntry)
         If Not serviceArchiveEnabled Then Return FilterCenterFiles(archiveStore.List())
         Dim rows = MedicalServiceExecutionService.ReadAttachments(scopedService, MedicalClinicalSql.UserNo())
-        Dim values As New List(Of VelratoArchiveEntry)
+        Dim values As New List(Of SilaArchiveEntry)
         For Each row As DataRow In rows.Rows
             ' A null SaveDate becomes Date.MinValue.
-            values.Add(New VelratoArchiveEntry With {.IDNumber = CLng(row("IDNumber")), .FileName = Convert.ToString(row("FileName")), .FileType = Convert.ToString(row("FileType")), .FileGroup = Convert.ToString(row("FileGroup")), .SavedAt = If(IsDBNull(row("SaveDate")), Date.MinValue, CDate(row("SaveDate"))), .MedicalServiceID = scopedService.MedicalServiceID})
+            values.Add(New SilaArchiveEntry With {.IDNumber = CLng(row("IDNumber")), .FileName = Convert.ToString(row("FileName")), .FileType = Convert.ToString(row("FileType")), .FileGroup = Convert.ToString(row("FileGroup")), .SavedAt = If(IsDBNull(row("SaveDate")), Date.MinValue, CDate(row("SaveDate"))), .MedicalServiceID = scopedService.MedicalServiceID})
         Next
         Return FilterCenterFiles(values)
     End Function
@@ -214,7 +214,7 @@ Partial Public Class FrmScanner
         Dim path As String = staging.NewPath("صورة-" & Date.Now.ToString("yyyyMMdd-HHmmss") & ".png")
         source.Save(path, Drawing.Imaging.ImageFormat.Png)
         ' Only record archives, not service archives, mark new images as LegacyImage.
-        Dim entry As New VelratoArchiveEntry With {.FileName = IO.Path.GetFileName(path), .FileType = ".png", .FileGroup = VelratoArchiveGroups.Normalize(selectedGroup), .LocalPath = path, .LegacyImage = Not serviceArchiveEnabled, .SavedAt = Date.Now, .TypeIcon = TypeIcon(".png")}
+        Dim entry As New SilaArchiveEntry With {.FileName = IO.Path.GetFileName(path), .FileType = ".png", .FileGroup = VelratoArchiveGroups.Normalize(selectedGroup), .LocalPath = path, .LegacyImage = Not serviceArchiveEnabled, .SavedAt = Date.Now, .TypeIcon = TypeIcon(".png")}
         entries.Add(entry)
         ApplyAvailability()
         FocusArchiveEntry(entry)
@@ -231,7 +231,7 @@ Partial Public Class FrmScanner
         Try
             ' A path given by the caller is captured into a staging area that is disposed
             ' after the insert.
-            Using stagingArea As New VelratoArchiveStaging
+            Using stagingArea As New SilaArchiveStaging
                 Dim entry = stagingArea.Capture(SelectedFilePath, VelratoArchiveGroups.Normalize(selectedGroup))
                 If serviceArchiveEnabled Then
                     If serviceReadOnly OrElse scopedService.IsArchiveReadOnly Then Throw New UnauthorizedAccessException("This service archive is read-only.")
@@ -241,7 +241,7 @@ Partial Public Class FrmScanner
                     entry.IDNumber = MedicalServiceExecutionService.AddAttachment(scopedService, entry.FileName, entry.FileType, entry.FileGroup, IO.File.ReadAllBytes(entry.LocalPath), MedicalClinicalSql.UserNo())
                     RememberServiceFile(entry)
                 Else
-                    Dim store As New VelratoArchiveStore(MedicalClinicalSql.ConnectionString(), CLng(OBJ.ToDec(SelectedDocumentID, Nothing)), SelectedDocumentType, MedicalClinicalSql.UserNo()) With {.SourceKey = ArchiveSourceKey}
+                    Dim store As New SilaArchiveStore(MedicalClinicalSql.ConnectionString(), CLng(OBJ.ToDec(SelectedDocumentID, Nothing)), SelectedDocumentType, MedicalClinicalSql.UserNo()) With {.SourceKey = ArchiveSourceKey}
                     entry.IDNumber = store.Insert(entry)
                     SetUserHistory(SelectedDocumentType, CLng(OBJ.ToDec(SelectedDocumentID, Nothing)), "إضافة مرفق للأرشيف", entry.FileName & " — " & SelectedLblTitel)
                 End If
@@ -256,7 +256,7 @@ Partial Public Class FrmScanner
         BtnSave.PerformClick()
     End Sub
 
-    Private Sub SaveEntry(entry As VelratoArchiveEntry)
+    Private Sub SaveEntry(entry As SilaArchiveEntry)
         If serviceReadOnly Then Throw New UnauthorizedAccessException("This service archive is read-only.")
         If IsDocumentDon Then Throw New UnauthorizedAccessException("This archive is read-only.")
         If Not serviceArchiveEnabled Then
@@ -274,7 +274,7 @@ Partial Public Class FrmScanner
                     ' and a mismatch stops the save.
                     Dim check As String = staging.NewPath(entry.FileName)
                     IO.File.WriteAllBytes(check, payload)
-                    If Not VelratoArchiveStore.SameContent(check, entry.LocalPath) Then Throw New IO.IOException("تعذر مطابقة نتيجة الحفظ السابقة.")
+                    If Not SilaArchiveStore.SameContent(check, entry.LocalPath) Then Throw New IO.IOException("تعذر مطابقة نتيجة الحفظ السابقة.")
                     entry.IDNumber = entry.AttemptedID
                     ' The service context is reloaded after adopting the earlier ID.
                     scopedService = MedicalServiceExecutionService.LoadContext(scopedService.ConnectionString, scopedService.MedicalServiceID, MedicalClinicalSql.UserNo())
@@ -293,20 +293,20 @@ Partial Public Class FrmScanner
             entry.IDNumber = MedicalServiceExecutionService.AddAttachmentWithReceipt(scopedService, entry.FileName, entry.FileType, entry.FileGroup, IO.File.ReadAllBytes(entry.LocalPath), MedicalClinicalSql.UserNo(), Sub(result) entry.AttemptedID = result)
         End If
     End Sub
-    Private Sub RememberServiceFile(entry As VelratoArchiveEntry)
+    Private Sub RememberServiceFile(entry As SilaArchiveEntry)
         If Not SavedServiceFiles.AsEnumerable().Any(Function(x) CLng(x("IDNumber")) = entry.IDNumber) Then SavedServiceFiles.Rows.Add(entry.IDNumber, scopedService.MedicalServiceID, entry.FileName)
     End Sub
-    Private Function SelectedEntries() As List(Of VelratoArchiveEntry)
+    Private Function SelectedEntries() As List(Of SilaArchiveEntry)
         Dim checked = fileNodes.Where(Function(x) x.Value.Checked).Select(Function(x) x.Key).ToList()
         ' Checked nodes win. Otherwise the tree selection is used, with duplicate entries
         ' removed, then the current entry, then the focused node.
-        If checked.Count = 0 Then checked = GroupList.Selection.Cast(Of TreeListNode).Select(Function(x) TryCast(x.Tag, VelratoArchiveEntry)).Where(Function(x) x IsNot Nothing).Distinct().ToList()
-        Dim focusedEntry As VelratoArchiveEntry = If(GroupList.FocusedNode Is Nothing, Nothing, TryCast(GroupList.FocusedNode.Tag, VelratoArchiveEntry))
+        If checked.Count = 0 Then checked = GroupList.Selection.Cast(Of TreeListNode).Select(Function(x) TryCast(x.Tag, SilaArchiveEntry)).Where(Function(x) x IsNot Nothing).Distinct().ToList()
+        Dim focusedEntry As SilaArchiveEntry = If(GroupList.FocusedNode Is Nothing, Nothing, TryCast(GroupList.FocusedNode.Tag, SilaArchiveEntry))
         If checked.Count = 0 AndAlso currentEntry IsNot Nothing Then checked.Add(currentEntry)
         If checked.Count = 0 AndAlso focusedEntry IsNot Nothing Then checked.Add(focusedEntry)
         Return checked
     End Function
-    Private Function MaterializeOriginal(entry As VelratoArchiveEntry) As String
+    Private Function MaterializeOriginal(entry As SilaArchiveEntry) As String
         ' This check runs before any local copy is reused, so a saved entry removed from the
         ' archive fails even if its file is still on disk.
         If entry.IDNumber > 0 AndAlso Not ReadEntries().Any(Function(x) x.IDNumber = entry.IDNumber) Then Throw New IO.IOException("الملف لم يعد متاحًا في هذا الأرشيف.")

@@ -48,8 +48,8 @@ Partial Public Class FrmScanner
     Friend WithEvents BtnPrint As DevExpress.XtraEditors.SimpleButton
 
     Public Event ArchiveReady As EventHandler
-    Private centerStore As SilaArchiveCenterStore
-    Private centerReference As SilaArchiveFileRef
+    Private centerStore As VelratoArchiveCenterStore
+    Private centerReference As VelratoArchiveFileRef
     Private centerPreviewOnly As Boolean
     Private phoneUploadAvailable As Boolean
     Private browseFolder As String

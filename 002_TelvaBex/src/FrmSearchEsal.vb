@@ -379,7 +379,7 @@ Public Class FrmSearchEsal
     End Function
 
     Private Sub FrmSearchEsal_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        If SilaDocumentNumbering.CompanyUsesPrefixes() Then
+        If VelratoDocumentNumbering.CompanyUsesPrefixes() Then
             ' في وضع البادئة يتم عرض الرقم التسلسلي فقط
             colEsalID.Visible = False
         End If

@@ -72,7 +72,7 @@ Public Class FrmSearchFatKhedma
         Dim CashCardCols As String = ""
         ' The cash and card split columns are selected only when the database has them, so the
         ' reader at 579 checks the result before touching them.
-        If SilaHospitalSettlement.SplitColumnsExist(OBJ.SQLconn) Then CashCardCols = " a.HospitalCashAmount, a.HospitalCardAmount,"
+        If VelratoHospitalSettlement.SplitColumnsExist(OBJ.SQLconn) Then CashCardCols = " a.HospitalCashAmount, a.HospitalCardAmount,"
         Dim sqlStat As String = "SELECT a.FatoraID, a.SickNo, a.PayMethod, a.Alsafy, a.SaveDate, a.VisitType, a.EnterNo," &
                                 CashCardCols &
                                 " b.SickName, b.TreeID, c.EiadaName, d.DocName, u.UserName" &
@@ -146,8 +146,8 @@ Public Class FrmSearchFatKhedma
                 For Each fat As DataRow In fats.Rows
                     If Not fat.IsNull("PayMethod") Then
                         ' Rows with a null PayMethod keep both display columns empty.
-                        fat("PayMethod2") = SilaHospitalSettlement.TransactionTypeName(fat("PayMethod"))
-                        fat("PayChannelName") = SilaHospitalSettlement.ChannelNameFromRow(fat("PayMethod"), If(SplitCashCardExists, fat("HospitalCashAmount"), Nothing), If(SplitCashCardExists, fat("HospitalCardAmount"), Nothing))
+                        fat("PayMethod2") = VelratoHospitalSettlement.TransactionTypeName(fat("PayMethod"))
+                        fat("PayChannelName") = VelratoHospitalSettlement.ChannelNameFromRow(fat("PayMethod"), If(SplitCashCardExists, fat("HospitalCashAmount"), Nothing), If(SplitCashCardExists, fat("HospitalCardAmount"), Nothing))
                     End If
                 Next
 

@@ -153,7 +153,7 @@ Partial Public Class FrmSearchItem
         If IsFormUnavailable() Then Exit Function
 
         Dim currentConnectionString = OBJ.SQLconn.ConnectionString
-        Dim itemFilterController As New VelratoItemFilterDimensionFilterController(ItemFilterGroup, ItemFilterClassification, currentConnectionString, True)
+        Dim itemFilterController As New SilaItemFilterDimensionFilterController(ItemFilterGroup, ItemFilterClassification, currentConnectionString, True)
         itemFilterController.SelectedGroupID = _selectedItemFilterGroupID
         itemFilterController.SelectedClassificationID = _selectedItemFilterClassificationID
         _itemFilterController = itemFilterController

@@ -167,7 +167,7 @@ Partial Public Class FrmSearchItem
             String.Equals(_itemFilterLookupConnectionString, connectionString, StringComparison.Ordinal)
 
         If Not canReuseItemFilterController Then
-            _itemFilterController = New VelratoItemFilterDimensionFilterController(ItemFilterGroup, ItemFilterClassification, connectionString, True)
+            _itemFilterController = New SilaItemFilterDimensionFilterController(ItemFilterGroup, ItemFilterClassification, connectionString, True)
             _itemFilterController.SelectedGroupID = _selectedItemFilterGroupID
             _itemFilterController.SelectedClassificationID = _selectedItemFilterClassificationID
             _itemFilterLookupConnectionString = connectionString

@@ -73,7 +73,7 @@ Partial Public Class FrmSearchItem
     ''' Compile-time constant, in milliseconds as named. For example, 300 means 0.3 seconds.
     ''' </summary>
     Private Const SearchTypingDelayMilliseconds As Integer = 300
-    Private _itemImageViewLoader As SilaItemImageViewLoader
+    Private _itemImageViewLoader As VelratoItemImageViewLoader
     Private _itemImageAdjustQueued As Boolean
     ''' <summary>
     ''' Defaults to 0 until assigned, so 0 cannot be told apart from an ID that was never set.

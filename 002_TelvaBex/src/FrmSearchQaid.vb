@@ -29,7 +29,7 @@ Public Class FrmSearchQaid
     End Sub
 
     Private Sub FrmSearchQaid_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        If SilaDocumentNumbering.CompanyUsesPrefixes() Then
+        If VelratoDocumentNumbering.CompanyUsesPrefixes() Then
             colQaidID.Visible = False
         End If
         GridView1.OptionsView.RowAutoHeight = True

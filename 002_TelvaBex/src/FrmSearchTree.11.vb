@@ -122,7 +122,7 @@ Partial Public Class FrmSearchTree
             End Using
         Else
             Dim createdId As Long
-            Dim targetSubLedger As VelratoSubLedgerControl = SelectedSubLedgerControl()
+            Dim targetSubLedger As SilaSubLedgerControl = SelectedSubLedgerControl()
             If targetSubLedger IsNot Nothing Then
                 createdId = CreatePartyUnder(Me, targetSubLedger, Me.TxtSearch.Text)
             Else

@@ -193,7 +193,7 @@ Partial Public Class FrmSearchTree
         SubLedgerHint.ToolTip = SubLedgerHint.Text
     End Sub
 
-    Private Function SelectedSubLedgerControl() As VelratoSubLedgerControl
+    Private Function SelectedSubLedgerControl() As SilaSubLedgerControl
         If Not SubLedgerListShown() Then Return Nothing
         Dim chosen As Long = ChosenSubLedgerControlID()
         If chosen <= 0 Then Return Nothing
@@ -351,7 +351,7 @@ Partial Public Class FrmSearchTree
             Try
                 Dim chosen As Long = ChosenSubLedgerControlID()
                 ' 0 tells DecidePick there is no preferred control account.
-                Dim decision As VelratoPartyPickDecision = VelratoPartyLinkService.DecidePick(OBJ.SQLconn.ConnectionString, partyID, _subLedgerScope, SubLedgerRole, SubLedgerTypeHint, If(chosen > 0, chosen, 0L))
+                Dim decision As SilaPartyPickDecision = VelratoPartyLinkService.DecidePick(OBJ.SQLconn.ConnectionString, partyID, _subLedgerScope, SubLedgerRole, SubLedgerTypeHint, If(chosen > 0, chosen, 0L))
                 Select Case decision.Outcome
                     Case VelratoPartyPickOutcome.UseExisting
                         ' The form closes only when the selection succeeds; otherwise it stays
@@ -363,10 +363,10 @@ Partial Public Class FrmSearchTree
                         Using pick As New FrmPartyControlPick() With {
                                 .Kind = If(decision.Outcome = VelratoPartyPickOutcome.ChooseLinkOrControl, FrmPartyControlPick.PickKind.LinkOrControl, FrmPartyControlPick.PickKind.Link),
                                 .PartyName = partyName}
-                            For Each link As VelratoPartyLinkInfo In decision.Links
+                            For Each link As SilaPartyLinkInfo In decision.Links
                                 pick.Items.Add(New FrmPartyControlPick.PickItem() With {.Key = link.TreeID, .Caption = link.DisplayName, .TypeCaption = VelratoSubLedgerControlService.PartyTypeCaption(link.PartyType)})
                             Next
-                            For Each ledgerControl As VelratoSubLedgerControl In decision.Controls
+                            For Each ledgerControl As SilaSubLedgerControl In decision.Controls
                                 pick.Items.Add(New FrmPartyControlPick.PickItem() With {.Key = ledgerControl.TreeID, .IsControl = True, .Caption = "جديد تحت «" & ledgerControl.DisplayName & "»", .TypeCaption = VelratoSubLedgerControlService.PartyTypeCaption(ledgerControl.PartyType)})
                             Next
                             ' Cancelling, or a non-positive key, leaves the form open with nothing
@@ -391,7 +391,7 @@ Partial Public Class FrmSearchTree
                         Using pick As New FrmPartyControlPick() With {
                                 .Kind = FrmPartyControlPick.PickKind.Control,
                                 .PartyName = partyName}
-                            For Each ledgerControl As VelratoSubLedgerControl In decision.Controls
+                            For Each ledgerControl As SilaSubLedgerControl In decision.Controls
                                 pick.Items.Add(New FrmPartyControlPick.PickItem() With {.Key = ledgerControl.TreeID, .Caption = ledgerControl.TreeNum & " - " & ledgerControl.TreeName, .TypeCaption = VelratoSubLedgerControlService.PartyTypeCaption(ledgerControl.PartyType), .Detail = ledgerControl.Note})
                             Next
                             If pick.ShowDialog(Me) <> DialogResult.OK OrElse pick.ChosenKey <= 0 Then

@@ -69,7 +69,7 @@ Partial Public Class FrmSearchTree
             _subLedgerScope = Nothing
             _subLedgerCallerRoots = AllowedAccountRoots
             Dim showAll As Boolean = CanShowAllAccounts()
-            Dim scope As SilaSubLedgerPickScope = Nothing
+            Dim scope As VelratoSubLedgerPickScope = Nothing
             ' Scope lookup is skipped for groups-only mode, fixed caller roots without parties, a
             ' custom query, or no connection. In those cases scope stays Nothing.
             If Not (AccountGroupsOnly OrElse (AllowedAccountRoots IsNot Nothing AndAlso Not AllowParties) OrElse Not String.IsNullOrEmpty(SQLQuery) OrElse OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing) Then

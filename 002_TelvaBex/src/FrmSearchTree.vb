@@ -84,7 +84,7 @@ Partial Public Class FrmSearchTree
 
     ' Central-source subledger scope model. The singular TreeID selection is
     ' still converted at the form boundary until the public shape is redesigned.
-    Private _subLedgerScope As SilaSubLedgerPickScope
+    Private _subLedgerScope As VelratoSubLedgerPickScope
     Private _subLedgerResolved As Boolean
     Private _subLedgerOwnsRoots As Boolean
     Private _subLedgerBinding As Boolean

@@ -163,7 +163,7 @@ Partial Public Class FrmSecurity
         PermissionV2GrantUnavailableCatalogKeys = False
         PermissionV2FullScopeReviewPending = False
         PermissionV2FullGrantCommand = Nothing
-        Dim profile = VelratoPermissionV2Repository.LoadRoleProfile(groupNoValue)
+        Dim profile = SilaPermissionV2Repository.LoadRoleProfile(groupNoValue)
         If profile.State = VelratoRoleResourceProfileState.LoadFailed Then
             PermissionV2LoadFailed = True
             XtraMessageBox.Show("تعذر تحميل صلاحيات هذه المجموعة (" & profile.Error & "). أبقينا ما هو معروض الآن، والحفظ معطل حتى يعاد فتح المجموعة بنجاح.", "صلاحيات المستخدمين", MessageBoxButtons.OK, MessageBoxIcon.Warning)

@@ -41,7 +41,7 @@ Partial Public Class FrmSecurity
             If Not VelratoPermissionCatalog.IsKeyOnlyRoleDefinition(definition) Then Continue For
             ' Resources under review are skipped, so their key-only keys are not reported here.
             If reviewedResources IsNot Nothing AndAlso reviewedResources.Contains(definition.ResourceKey) Then Continue For
-            Dim expected As VelratoPermissionRoleKeyEditState = Nothing
+            Dim expected As SilaPermissionRoleKeyEditState = Nothing
             ' Every managed key-only key needs a recorded prior state. A missing one throws
             ' instead of guessing, which stops the save.
             If Not PermissionV2KeyOnlyEditStates.TryGetValue(key, expected) Then
@@ -54,7 +54,7 @@ Partial Public Class FrmSecurity
         Return changes
     End Function
 
-    Private Function SavePermissionV2Role(connection As SqlConnection, transaction As SqlTransaction, groupNoValue As Long, reviewedResources As HashSet(Of String), nativeStamp As VelratoPermissionRoleEditStamp, keyOnlyChanges As Dictionary(Of String, Boolean), currentIntentContext As VelratoPermissionCurrentIntentWriteContext) As Dictionary(Of String, Integer)
+    Private Function SavePermissionV2Role(connection As SqlConnection, transaction As SqlTransaction, groupNoValue As Long, reviewedResources As HashSet(Of String), nativeStamp As SilaPermissionRoleEditStamp, keyOnlyChanges As Dictionary(Of String, Boolean), currentIntentContext As SilaPermissionCurrentIntentWriteContext) As Dictionary(Of String, Integer)
         ' Returns Nothing outside V2 mode, and nothing is written.
         If Not PermissionTreeV2Mode Then Return Nothing
         Dim grants = CollectPermissionV2Grants()
@@ -66,7 +66,7 @@ Partial Public Class FrmSecurity
         End If
         ' Both writes share the caller's transaction. The intent commit takes the versions this
         ' save returns, so it must run second.
-        Dim versions = VelratoPermissionV2Repository.SaveRoleManagedWithKeyOnlyChanges(connection, transaction, groupNoValue, grants,
+        Dim versions = SilaPermissionV2Repository.SaveRoleManagedWithKeyOnlyChanges(connection, transaction, groupNoValue, grants,
                                                managedKeys, CollectPermissionV2Scopes(),
                                                CollectManagedPermissionV2Resources(), CLng(OBJ.ToDec(User)),
                                                reviewedResources, PermissionV2ProfileVersions,

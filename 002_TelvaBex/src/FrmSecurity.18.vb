@@ -41,7 +41,7 @@ Partial Public Class FrmSecurity
         ''' </summary>
         Public Property PermissionIDs As List(Of Integer)
         Public Property IsApplication As Boolean
-        Public Property PinRoute As VelratoWorkspaceRouteDescriptor
+        Public Property PinRoute As SilaWorkspaceRouteDescriptor
         Public Property Pinned As Boolean
         Public Property Granted As Object
         Public Property BookResource As String

@@ -232,7 +232,7 @@ Partial Public Class FrmSecurity
         End Try
     End Sub
 
-    Private Function PermissionTemplateDefinitions() As List(Of VelratoPermissionTemplateDefinition)
+    Private Function PermissionTemplateDefinitions() As List(Of SilaPermissionTemplateDefinition)
         Return VelratoPermissionTemplates.LegacyDefinitions()
     End Function
 
@@ -315,7 +315,7 @@ Partial Public Class FrmSecurity
         End Using
     End Sub
 
-    Private Sub ApplyPermissionTemplate(template As VelratoPermissionTemplateDefinition)
+    Private Sub ApplyPermissionTemplate(template As SilaPermissionTemplateDefinition)
         If PermissionTreeData Is Nothing OrElse template Is Nothing Then Return
         If Not VelratoPermissionTemplates.IsAvailableForCurrentContext(template.TemplateName) Then Return
 
@@ -348,7 +348,7 @@ Partial Public Class FrmSecurity
         CollapsePermissionTree()
     End Sub
 
-    Private Function PermissionTemplateRowMatches(row As DataRow, template As VelratoPermissionTemplateDefinition) As Boolean
+    Private Function PermissionTemplateRowMatches(row As DataRow, template As SilaPermissionTemplateDefinition) As Boolean
         If row Is Nothing OrElse template Is Nothing Then Return False
         Dim fieldName = row("FieldName").ToString()
         If fieldName = String.Empty Then Return False
@@ -356,14 +356,14 @@ Partial Public Class FrmSecurity
         Return PermissionTemplateFieldMatches(fieldName, template.ExactFields, template.PrefixFields)
     End Function
 
-    Private Function PermissionTemplateRowExcluded(row As DataRow, template As VelratoPermissionTemplateDefinition) As Boolean
+    Private Function PermissionTemplateRowExcluded(row As DataRow, template As SilaPermissionTemplateDefinition) As Boolean
         If row Is Nothing OrElse template Is Nothing Then Return False
         Dim fieldName = row("FieldName").ToString()
         If fieldName <> String.Empty AndAlso PermissionTemplateFieldMatches(fieldName, template.ExcludedFields, template.ExcludedPrefixes) Then Return True
         Return PermissionTemplateRowInTree(row, template.ExcludedSubtreeFields, template.ExcludedSubtreePrefixes)
     End Function
 
-    Private Function PermissionTemplateRowInIncludedTree(row As DataRow, template As VelratoPermissionTemplateDefinition) As Boolean
+    Private Function PermissionTemplateRowInIncludedTree(row As DataRow, template As SilaPermissionTemplateDefinition) As Boolean
         If row Is Nothing OrElse template Is Nothing Then Return False
         Return PermissionTemplateRowInTree(row, template.SubtreeFields, template.SubtreePrefixes)
     End Function

@@ -197,7 +197,7 @@ Partial Public Class FrmSecurity
         Using SaveStatus.BeginLoading()
             Dim dr As DataRow = dt.Rows(0)
             If Not PermissionTreeV2Mode Then
-                Dim result = VelratoPermissionV2Repository.LoadRoleProfile(Convert.ToInt64(groupNoValue))
+                Dim result = SilaPermissionV2Repository.LoadRoleProfile(Convert.ToInt64(groupNoValue))
                 PermissionV2LoadFailed = result.State = VelratoRoleResourceProfileState.LoadFailed
                 PermissionNativeRoleStamp = result.NativeStamp
                 If Not PermissionV2LoadFailed Then
@@ -328,12 +328,12 @@ Partial Public Class FrmSecurity
             If PermissionTreeV2Mode AndAlso NormalizeReviewedPermissionV2Resources(ReviewedResources) > 0 Then SaveSecurityGroupAdaptationNote = "بقيت الصلاحيات غير المتاحة كما هي."
             Dim KeyOnlyChanges As Dictionary(Of String, Boolean) = If(PermissionTreeV2Mode, CollectPermissionV2KeyOnlyChanges(CollectPermissionV2Grants(), CollectManagedPermissionV2Keys(), ReviewedResources), Nothing)
             Dim SavedProfileVersions As Dictionary(Of String, Integer) = Nothing
-            Dim SavedKeyOnlyStates As Dictionary(Of String, VelratoPermissionRoleKeyEditState) = Nothing
-            Dim CommittedEditStamp As VelratoPermissionRoleEditStamp = PermissionNativeRoleStamp
+            Dim SavedKeyOnlyStates As Dictionary(Of String, SilaPermissionRoleKeyEditState) = Nothing
+            Dim CommittedEditStamp As SilaPermissionRoleEditStamp = PermissionNativeRoleStamp
             Dim Published As Boolean
             Using Connection As New SqlConnection(Obj.SQLconn.ConnectionString)
                 Connection.Open()
-                Dim ImmediateIntentWrite As VelratoPermissionCurrentIntentWriteContext = Nothing
+                Dim ImmediateIntentWrite As SilaPermissionCurrentIntentWriteContext = Nothing
                 ' The intent write is prepared on the open connection before the transaction
                 ' starts. It is bound inside the transaction after the company lock is taken.
                 If PermissionTreeV2Mode AndAlso isUpdate Then ImmediateIntentWrite = VelratoPermissionPriorPolicyStore.PrepareRoleCurrentIntentWrite(Connection, CommittedEditStamp, PermissionV2ProfileVersions, PermissionV2FullGrantCommand, PermissionV2FullScopeReviewPending, ReviewedResources)
@@ -348,7 +348,7 @@ Partial Public Class FrmSecurity
                             ' since it was loaded fails here with nothing yet modified.
                             VelratoPermissionPriorPolicyStore.AssertRoleEditStamp(Connection, Transaction, CLng(Obj.ToDec(GroupNo.Text, Nothing)), CommittedEditStamp)
                             PrepareGroupSheetSave(Connection, Transaction, CLng(Obj.ToDec(GroupNo.Text, Nothing)))
-                            If PermissionTreeV2Mode Then VelratoPermissionV2Repository.CaptureLegacyCompatibility(Connection, Transaction, CLng(Obj.ToDec(GroupNo.Text, Nothing)), CollectManagedPermissionV2Resources(), ReviewedResources, CommittedEditStamp)
+                            If PermissionTreeV2Mode Then SilaPermissionV2Repository.CaptureLegacyCompatibility(Connection, Transaction, CLng(Obj.ToDec(GroupNo.Text, Nothing)), CollectManagedPermissionV2Resources(), ReviewedResources, CommittedEditStamp)
                             ExecuteSecurityUpdate(Connection, Transaction, Values)
                             savedGroupNo = CLng(Obj.ToDec(GroupNo.Text, Nothing))
                         Else
@@ -362,15 +362,15 @@ Partial Public Class FrmSecurity
                             ' The new role's intent includes the unavailable catalog keys only
                             ' when the grant flag is set.
                             If PermissionTreeV2Mode AndAlso PermissionV2GrantUnavailableCatalogKeys Then NewRoleIntent.UnionWith(PermissionV2UnavailableCatalogKeys())
-                            CommittedEditStamp = VelratoPermissionV2Repository.InitializeNewRoleIntent(Connection, Transaction, savedGroupNo, NewRoleIntent, If(PermissionTreeV2Mode, CollectPermissionV2Scopes(), Nothing), CLng(Obj.ToDec(User, Nothing)))
-                            If PermissionTreeV2Mode Then VelratoPermissionV2Repository.CaptureLegacyCompatibility(Connection, Transaction, savedGroupNo, CollectManagedPermissionV2Resources(), ReviewedResources, CommittedEditStamp)
+                            CommittedEditStamp = SilaPermissionV2Repository.InitializeNewRoleIntent(Connection, Transaction, savedGroupNo, NewRoleIntent, If(PermissionTreeV2Mode, CollectPermissionV2Scopes(), Nothing), CLng(Obj.ToDec(User, Nothing)))
+                            If PermissionTreeV2Mode Then SilaPermissionV2Repository.CaptureLegacyCompatibility(Connection, Transaction, savedGroupNo, CollectManagedPermissionV2Resources(), ReviewedResources, CommittedEditStamp)
                         End If
                         Dim savedV2Profiles As Dictionary(Of String, Integer) = SavePermissionV2Role(Connection, Transaction, savedGroupNo, ReviewedResources, CommittedEditStamp, KeyOnlyChanges, ImmediateIntentWrite)
                         ' The witness is captured right after the role save. It is compared again
                         ' just before commit, so any change that later steps in this transaction
                         ' make to role-managed state aborts the whole save.
                         Dim LateRoleWriteWitness As String = VelratoPermissionPriorPolicyStore.RoleManagedWriteWitness(Connection, Transaction, savedGroupNo)
-                        If Not PermissionTreeV2Mode AndAlso isUpdate Then VelratoPermissionV2Repository.SaveRole(Connection, Transaction, savedGroupNo, VelratoPermissionPriorPolicyStore.LegacyRoleIntent(Connection, Transaction, savedGroupNo), Nothing, CLng(Obj.ToDec(User, Nothing)), CommittedEditStamp)
+                        If Not PermissionTreeV2Mode AndAlso isUpdate Then SilaPermissionV2Repository.SaveRole(Connection, Transaction, savedGroupNo, VelratoPermissionPriorPolicyStore.LegacyRoleIntent(Connection, Transaction, savedGroupNo), Nothing, CLng(Obj.ToDec(User, Nothing)), CommittedEditStamp)
                         If PermissionGroupPinsReady Then VelratoWorkspaceGroupShortcutService.Save(Connection, Transaction, savedGroupNo, PermissionGroupPins.Values)
                         If PermissionHomeSectionsReady Then VelratoWorkspaceGroupHomeSectionService.Save(Connection, Transaction, savedGroupNo, Math.Max(0L, VelratoWorkspaceAuthorizationService.CurrentUserNumber()), CollectHomeSectionStates())
                         SaveGroupSheets(Connection, Transaction, savedGroupNo)
@@ -386,7 +386,7 @@ Partial Public Class FrmSecurity
                             ' SaveSecurityGroupPriorCode.
                             If LateRoleWriteWitness <> VelratoPermissionPriorPolicyStore.RoleManagedWriteWitness(Connection, Transaction, savedGroupNo) Then Throw New InvalidOperationException("PERMISSION_PRIOR_LATE_ROLE_WRITE_CHANGED")
                             VelratoPermissionPriorPolicyStore.VerifyRoleKeyOnlyChanges(Connection, Transaction, savedGroupNo, KeyOnlyChanges, CommittedEditStamp)
-                            SavedKeyOnlyStates = VelratoPermissionV2Repository.ReadRoleKeyOnlyEditStates(Connection, Transaction, savedGroupNo)
+                            SavedKeyOnlyStates = SilaPermissionV2Repository.ReadRoleKeyOnlyEditStates(Connection, Transaction, savedGroupNo)
                             For Each envelopeMembership As KeyValuePair(Of String, Boolean) In KeyOnlyChanges
                                 ' Each key-only change must read back with the same Allowed value.
                                 ' A missing or different key throws before commit, so a partly

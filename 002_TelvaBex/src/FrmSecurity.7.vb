@@ -273,7 +273,7 @@ Partial Public Class FrmSecurity
         End If
     End Sub
 
-    Private Shared Function OrderWorkflowActionHidden(definition As SilaPermissionDefinition) As Boolean
+    Private Shared Function OrderWorkflowActionHidden(definition As VelratoPermissionDefinition) As Boolean
         ' Definitions from backfill versions 1050 and 1055 are hidden only while order workflow is
         ' disabled.
         Return definition IsNot Nothing AndAlso (definition.BackfillVersion = 1050 OrElse definition.BackfillVersion = 1055) AndAlso Not SilaOrderWorkflowSettings.IsEnabled(Nothing)

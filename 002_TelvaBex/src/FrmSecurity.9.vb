@@ -12,7 +12,7 @@ Imports DevExpress.DataAccess.Excel
 Partial Public Class FrmSecurity
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Private Sub ArrangePermissionV2WorkspaceTree(layout As List(Of SilaWorkspaceModuleDefinition))
+    Private Sub ArrangePermissionV2WorkspaceTree(layout As List(Of VelratoWorkspaceModuleDefinition))
         PermissionWorkbenchLayout = layout
         CaptureWorkbenchIcons(layout)
 
@@ -29,7 +29,7 @@ Partial Public Class FrmSecurity
             .Max() + 1
         ' Lookups ignore case, and the first registration of a key wins. Command keys are
         ' registered before a group's source name, and both come before the module's page name.
-        Dim pageMap As New Dictionary(Of String, Tuple(Of SilaWorkspaceModuleDefinition, SilaWorkspaceCommandGroupDefinition))(StringComparer.OrdinalIgnoreCase)
+        Dim pageMap As New Dictionary(Of String, Tuple(Of VelratoWorkspaceModuleDefinition, VelratoWorkspaceCommandGroupDefinition))(StringComparer.OrdinalIgnoreCase)
         For Each item In layout
             For Each group In item.Groups
                 For Each command In group.Commands
@@ -47,7 +47,7 @@ Partial Public Class FrmSecurity
         Next
         PermissionTreeData.Rows.Clear()
 
-        Dim operationGroups As New Dictionary(Of String, SilaWorkspaceCommandGroupDefinition)(StringComparer.OrdinalIgnoreCase)
+        Dim operationGroups As New Dictionary(Of String, VelratoWorkspaceCommandGroupDefinition)(StringComparer.OrdinalIgnoreCase)
         Dim appDisplayRows As New Dictionary(Of String, DataRow)(StringComparer.OrdinalIgnoreCase)
         Dim groupDisplayRows As New Dictionary(Of String, DataRow)(StringComparer.OrdinalIgnoreCase)
         ' Rows with no field name and no action key of any kind are dropped from the tree.
@@ -60,7 +60,7 @@ Partial Public Class FrmSecurity
             Dim fieldName As String = Convert.ToString(row("FieldName"))
             Dim resourceKey As String = Convert.ToString(row("ResourceKey"))
             Dim accessKey As String = PermissionV2Key(row, "Access")
-            Dim permission As SilaPermissionDefinition = SilaPermissionCatalog.Find(accessKey)
+            Dim permission As VelratoPermissionDefinition = SilaPermissionCatalog.Find(accessKey)
             Dim permissionName As String = PermissionV2OperationAnchor(fieldName)
             If permissionName = String.Empty Then permissionName = fieldName
             If permission IsNot Nothing AndAlso permission.LicensePermissionName <> String.Empty Then
@@ -73,7 +73,7 @@ Partial Public Class FrmSecurity
             If resourceKey.StartsWith("archive.", StringComparison.OrdinalIgnoreCase) Then permissionName = "BarArchiveCenter"
             If resourceKey = "hospital.invoice" Then permissionName = "BarHospitalKhedma"
 
-            Dim owner As Tuple(Of SilaWorkspaceModuleDefinition, SilaWorkspaceCommandGroupDefinition) = Nothing
+            Dim owner As Tuple(Of VelratoWorkspaceModuleDefinition, VelratoWorkspaceCommandGroupDefinition) = Nothing
             pageMap.TryGetValue(permissionName, owner)
             ' The catalog fallback shares operationGroups, so each module gets a single synthetic
             ' operations group.
@@ -115,7 +115,7 @@ Partial Public Class FrmSecurity
             newRow("PermissionType") = If(accessKey <> String.Empty, "وظيفة", "صلاحية تشغيل")
             If resourceKey = String.Empty Then newRow("ScopeMode") = DBNull.Value
             Dim isRibbonPage As Boolean = fieldName.StartsWith("RibbonPage", StringComparison.OrdinalIgnoreCase)
-            Dim ribbonOwners As List(Of SilaWorkspaceModuleDefinition) = layout _
+            Dim ribbonOwners As List(Of VelratoWorkspaceModuleDefinition) = layout _
                 .Where(Function(item) item.Groups.Any(Function(group) group.SourceGroup IsNot Nothing AndAlso String.Equals(group.SourceGroup.Name, fieldName, StringComparison.OrdinalIgnoreCase))) _
                 .ToList()
             ' A ribbon page is shared only when it is the source group of more than one module.
@@ -161,7 +161,7 @@ Partial Public Class FrmSecurity
             For Each actionName In PermissionV2Actions.Where(Function(item) item <> "Access")
                 Dim actionAccessKey As String = PermissionV2Key(row, actionName)
                 If actionAccessKey <> String.Empty Then
-                    Dim actionPermission As SilaPermissionDefinition = SilaPermissionCatalog.Find(actionAccessKey)
+                    Dim actionPermission As VelratoPermissionDefinition = SilaPermissionCatalog.Find(actionAccessKey)
                     Dim actionRow As DataRow = NewPermissionV2DisplayRow(nextID, CInt(newRow("ID")), If(actionPermission Is Nothing, actionName, actionPermission.Caption), "إجراء", appKey)
                     actionRow("AccessKey") = actionAccessKey
                     actionRow("Allowed") = row(actionName)
@@ -186,8 +186,8 @@ Partial Public Class FrmSecurity
     ''' when there is no such permission, no module key, no app in the catalog, or no matching
     ''' module in the layout.
     ''' </summary>
-    Private Function PermissionV2CatalogApplicationOwner(layout As List(Of SilaWorkspaceModuleDefinition), row As DataRow, operationGroups As Dictionary(Of String, SilaWorkspaceCommandGroupDefinition)) As Tuple(Of SilaWorkspaceModuleDefinition, SilaWorkspaceCommandGroupDefinition)
-        Dim permission As SilaPermissionDefinition = Nothing
+    Private Function PermissionV2CatalogApplicationOwner(layout As List(Of VelratoWorkspaceModuleDefinition), row As DataRow, operationGroups As Dictionary(Of String, VelratoWorkspaceCommandGroupDefinition)) As Tuple(Of VelratoWorkspaceModuleDefinition, VelratoWorkspaceCommandGroupDefinition)
+        Dim permission As VelratoPermissionDefinition = Nothing
         For Each actionName In PermissionV2Actions
             permission = SilaPermissionCatalog.Find(PermissionV2Key(row, actionName))
             If permission IsNot Nothing Then Exit For
@@ -195,11 +195,11 @@ Partial Public Class FrmSecurity
         If permission Is Nothing OrElse String.IsNullOrWhiteSpace(permission.ModuleKey) Then Return Nothing
         Dim app As SilaAppDefinition = SilaAppCatalog.Find(permission.ModuleKey)
         If app Is Nothing Then Return Nothing
-        Dim item As SilaWorkspaceModuleDefinition = layout.FirstOrDefault(Function(x) String.Equals(x.Key, app.Key, StringComparison.OrdinalIgnoreCase))
+        Dim item As VelratoWorkspaceModuleDefinition = layout.FirstOrDefault(Function(x) String.Equals(x.Key, app.Key, StringComparison.OrdinalIgnoreCase))
         If item Is Nothing Then Return Nothing
-        Dim group As SilaWorkspaceCommandGroupDefinition = Nothing
+        Dim group As VelratoWorkspaceCommandGroupDefinition = Nothing
         If Not operationGroups.TryGetValue(item.Key, group) Then
-            group = New SilaWorkspaceCommandGroupDefinition With {.Key = "catalog-operations", .Caption = "صلاحيات التشغيل", .DisplayOrder = 100000}
+            group = New VelratoWorkspaceCommandGroupDefinition With {.Key = "catalog-operations", .Caption = "صلاحيات التشغيل", .DisplayOrder = 100000}
             operationGroups.Add(item.Key, group)
         End If
         Return Tuple.Create(item, group)

@@ -190,7 +190,7 @@ Partial Public Class FrmSecurity
             "|sheets:" & GroupSheetSignature()
     End Function
 
-    Private Function WorkbenchPinRoute(row As DataRow) As VelratoWorkspaceRouteDescriptor
+    Private Function WorkbenchPinRoute(row As DataRow) As SilaWorkspaceRouteDescriptor
         Dim sourceName = Convert.ToString(row("FieldName"))
         ' Blank names and RibbonPage entries never get a pin route. Otherwise the first matching
         ' command wins, in layout order.
@@ -200,7 +200,7 @@ Partial Public Class FrmSecurity
             For Each group In [module].Groups
                 Dim command = group.Commands.FirstOrDefault(Function(item) item.CommandName = sourceName)
                 If command IsNot Nothing Then
-                    Return New VelratoWorkspaceRouteDescriptor() With {
+                    Return New SilaWorkspaceRouteDescriptor() With {
                         .ModuleKey = [module].Key,
                         .SourceCommandName = sourceName,
                         .TargetKind = VelratoWorkspaceShortcutTargetKind.RibbonCommand,

@@ -80,7 +80,7 @@ Partial Public Class FrmSecurity
     Friend WithEvents RepositoryPermissionCheck As DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit
     Friend WithEvents PermissionTemplateCombo As DevExpress.XtraEditors.ComboBoxEdit
     Friend WithEvents LabelPermissionTemplate As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
 
     ''' <summary>
     ''' Nothing until filled, the same as GroupSheetData below.
@@ -120,18 +120,18 @@ Partial Public Class FrmSecurity
     Private PermissionV2UnknownGroupNo As Long
     Private PermissionV2InitialResourceState As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
     Private PermissionV2ProfileVersions As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
-    Private PermissionNativeRoleStamp As VelratoPermissionRoleEditStamp
-    Private PermissionV2KeyOnlyEditStates As New Dictionary(Of String, VelratoPermissionRoleKeyEditState)(StringComparer.OrdinalIgnoreCase)
+    Private PermissionNativeRoleStamp As SilaPermissionRoleEditStamp
+    Private PermissionV2KeyOnlyEditStates As New Dictionary(Of String, SilaPermissionRoleKeyEditState)(StringComparer.OrdinalIgnoreCase)
     Private PermissionV2GrantUnavailableCatalogKeys As Boolean
     Private PermissionV2FullScopeReviewPending As Boolean
-    Private PermissionV2FullGrantCommand As VelratoPermissionFullGrantCommandStamp
+    Private PermissionV2FullGrantCommand As SilaPermissionFullGrantCommandStamp
 
     Private PermissionWorkbenchReady As Boolean
     Private PermissionWorkbenchRefreshing As Boolean
     Private PermissionWorkbenchEntries As New List(Of PermissionFunctionEntry)
     Private PermissionWorkbenchBaseline As String
     Private PermissionWorkbenchLayout As New List(Of VelratoWorkspaceModuleDefinition)
-    Private PermissionGroupPins As New Dictionary(Of String, VelratoWorkspaceRouteDescriptor)(StringComparer.OrdinalIgnoreCase)
+    Private PermissionGroupPins As New Dictionary(Of String, SilaWorkspaceRouteDescriptor)(StringComparer.OrdinalIgnoreCase)
     ''' <summary>
     ''' These two flags start True, while the other Boolean state flags here start False.
     ''' </summary>

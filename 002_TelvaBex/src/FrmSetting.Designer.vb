@@ -9,7 +9,7 @@ Partial Class FrmSetting
         DescriptionLabel = New DevExpress.XtraEditors.LabelControl()
         Body = New System.Windows.Forms.Panel()
         ScopeGroup = New DevExpress.XtraEditors.GroupControl()
-        SaveStatus = New VelratoSaveStatusBar()
+        SaveStatus = New SilaSaveStatusBar()
         Commands = New System.Windows.Forms.TableLayoutPanel()
         btn_save = New DevExpress.XtraEditors.SimpleButton()
         BtnHospitalBootstrap = New DevExpress.XtraEditors.SimpleButton()

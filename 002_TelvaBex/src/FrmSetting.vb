@@ -17,7 +17,7 @@ Partial Public Class FrmSetting
     ''' Every Boolean flag in this class starts as False when the form is constructed, so a flag
     ''' that is never set reads as "off" rather than as unknown.
     ''' </summary>
-    Private _numberFormatSnapshot As SilaNumberFormat.Snapshot
+    Private _numberFormatSnapshot As VelratoNumberFormat.Snapshot
     Private _numberFormatLoading As Boolean
     Private _numberFormatBlocked As Boolean
     Private _MarbleSettingsLoading As Boolean

@@ -41,17 +41,17 @@ Partial Public Class FrmSheet
 
     Private Sub ApplyNumberingVisibility()
         Dim dt As Integer = CInt(TelvaBexModule.OBJ.ToDec(DocumentType.Text, Nothing))
-        NumberingGroup.Visible = _numberingReady AndAlso dt > 0 AndAlso SilaDocumentNumbering.SupportsPrefix(dt)
+        NumberingGroup.Visible = _numberingReady AndAlso dt > 0 AndAlso VelratoDocumentNumbering.SupportsPrefix(dt)
         colNumberPrefix.Visible = _numberingReady
         colNextPreview.Visible = _numberingReady
         BtnPrefixAll.Visible = _numberingReady
     End Sub
 
-    Private Function CurrentNumbering() As SilaDocumentNumbering.BookNumbering
+    Private Function CurrentNumbering() As VelratoDocumentNumbering.BookNumbering
         ' Same defaults as the list SQL: padding 5 when blank or not positive, and a next number
         ' of at least 1.
         Dim pad As Integer = CInt(TelvaBexModule.OBJ.ToDec(NumberPadding.Text, Nothing))
-        Return New SilaDocumentNumbering.BookNumbering() With {
+        Return New VelratoDocumentNumbering.BookNumbering() With {
             .Prefix = NumberPrefix.Text.Trim(),
             .Padding = If(pad <= 0, 5, pad),
             .Yearly = NumberYearly.Checked,
@@ -62,8 +62,8 @@ Partial Public Class FrmSheet
 
     Private Sub RefreshNumberPreview()
         If Not _numberingReady Then Return
-        Dim s As SilaDocumentNumbering.BookNumbering = CurrentNumbering()
-        NumberPreview.Text = If(s.Enabled, SilaDocumentNumbering.Preview(s),
+        Dim s As VelratoDocumentNumbering.BookNumbering = CurrentNumbering()
+        NumberPreview.Text = If(s.Enabled, VelratoDocumentNumbering.Preview(s),
                                 "الترقيم القديم (بلا بادئة): رقم المستند يُكتب أو يتسلسل كما كان")
     End Sub
 
@@ -80,7 +80,7 @@ Partial Public Class FrmSheet
             Dim c As String = Convert.ToString(TelvaBexModule.OBJ.GetValue("SELECT TOP(1) BranchNo FROM TblBranch WHERE BranchID=" & CLng(TelvaBexModule.OBJ.ToDec(BranchID.Text, Nothing)), "BranchNo")).Trim()
             ' The branch code is used only if it has 1 to 8 characters and passes prefix
             ' validation. Otherwise the suggestion has no branch part.
-            Return If(c.Length > 0 AndAlso c.Length <= 8 AndAlso SilaDocumentNumbering.ValidatePrefix(c) = "", c, "")
+            Return If(c.Length > 0 AndAlso c.Length <= 8 AndAlso VelratoDocumentNumbering.ValidatePrefix(c) = "", c, "")
         Catch
             Return ""
         End Try
@@ -88,7 +88,7 @@ Partial Public Class FrmSheet
 
     Private Sub BtnSuggestNumbering_Click(sender As Object, e As EventArgs) Handles BtnSuggestNumbering.Click
         Dim docType As Integer = CInt(TelvaBexModule.OBJ.ToDec(DocumentType.Text, Nothing))
-        If Not SilaDocumentNumbering.SupportsPrefix(docType) Then Return
+        If Not VelratoDocumentNumbering.SupportsPrefix(docType) Then Return
 
         If NumberPrefix.Text.Trim() = "" Then
             Dim order As Integer = 1
@@ -96,14 +96,14 @@ Partial Public Class FrmSheet
                 ' Counts the other live books of this type. Two others gives order 3.
                 order = CInt(TelvaBexModule.OBJ.ToDec(TelvaBexModule.OBJ.GetValue("SELECT COUNT(*) AS N FROM TblSheet WHERE Del<>1 AND DocumentType=" & docType & " AND SheetID<>" & CLng(TelvaBexModule.OBJ.ToDec(SheetID.Text, Nothing)), "N"), Nothing)) + 1
             End If
-            NumberPrefix.Text = SilaDocumentNumbering.SuggestPrefix(docType, BranchCodeForPrefix(), order)
+            NumberPrefix.Text = VelratoDocumentNumbering.SuggestPrefix(docType, BranchCodeForPrefix(), order)
         End If
         If NumberPadding.Text.Trim() = "" Then
             NumberPadding.Text = 5.ToString()
         End If
         ' Replaces any typed value. An existing book gets a number from its own history, and a new
         ' book starts at 1.
-        NextNumber.Text = (If(TelvaBexModule.OBJ.ToDec(SheetID.Text, Nothing) > 0, SilaDocumentNumbering.SuggestNextNumber(CLng(TelvaBexModule.OBJ.ToDec(SheetID.Text, Nothing)), docType), 1L)).ToString()
+        NextNumber.Text = (If(TelvaBexModule.OBJ.ToDec(SheetID.Text, Nothing) > 0, VelratoDocumentNumbering.SuggestNextNumber(CLng(TelvaBexModule.OBJ.ToDec(SheetID.Text, Nothing)), docType), 1L)).ToString()
         RefreshNumberPreview()
     End Sub
 
@@ -114,14 +114,14 @@ Partial Public Class FrmSheet
 
         ' No prefix, or a type without prefix support, clears all three fields so the book keeps
         ' the old numbering.
-        If prefix = "" OrElse Not SilaDocumentNumbering.SupportsPrefix(docType) Then
+        If prefix = "" OrElse Not VelratoDocumentNumbering.SupportsPrefix(docType) Then
             NumberPrefix.Text = ""
             NumberPadding.Text = ""
             NextNumber.Text = ""
             Return True
         End If
 
-        Dim prefixWarning As String = SilaDocumentNumbering.ValidatePrefix(prefix)
+        Dim prefixWarning As String = VelratoDocumentNumbering.ValidatePrefix(prefix)
         If prefixWarning <> "" Then
             XtraMessageBox.Show(prefixWarning, "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             NumberPrefix.Select()
@@ -145,8 +145,8 @@ Partial Public Class FrmSheet
         If CInt(TelvaBexModule.OBJ.ToDec(NumberPadding.Text, Nothing)) > 12 Then NumberPadding.Text = "12"
 
         If bookID > 0 Then
-            Dim stored As SilaDocumentNumbering.BookNumbering = SilaDocumentNumbering.ReadSettings(bookID)
-            Dim floorNext As Long = SilaDocumentNumbering.SuggestNextNumber(bookID, docType)
+            Dim stored As VelratoDocumentNumbering.BookNumbering = VelratoDocumentNumbering.ReadSettings(bookID)
+            Dim floorNext As Long = VelratoDocumentNumbering.SuggestNextNumber(bookID, docType)
             ' A blank or zero next number becomes the larger of the used-number floor and the
             ' stored counter. A disabled stored setting counts as 1.
             If TelvaBexModule.OBJ.ToDec(NextNumber.Text, Nothing) <= 0 Then
@@ -175,7 +175,7 @@ Partial Public Class FrmSheet
     Private Sub SuggestPrefixForNewBook()
         ' Runs only for a new book whose prefix is still empty.
         If Not _numberingReady OrElse TelvaBexModule.OBJ.ToDec(SheetID.Text, Nothing) > 0 OrElse NumberPrefix.Text.Trim() <> "" Then Return
-        If Not SilaDocumentNumbering.SupportsPrefix(CInt(TelvaBexModule.OBJ.ToDec(DocumentType.Text, Nothing))) Then Return
+        If Not VelratoDocumentNumbering.SupportsPrefix(CInt(TelvaBexModule.OBJ.ToDec(DocumentType.Text, Nothing))) Then Return
         ' Suggests only once some live book already uses a prefix, so databases still on the old
         ' numbering are left alone.
         If TelvaBexModule.OBJ.ToDec(TelvaBexModule.OBJ.GetValue("SELECT COUNT(*) AS N FROM TblSheet WHERE Del<>1 AND LEN(LTRIM(RTRIM(ISNULL(NumberPrefix,N''))))>0", "N"), Nothing) = 0 Then Return
@@ -184,9 +184,9 @@ Partial Public Class FrmSheet
 
     Private Sub BtnPrefixAll_Click(sender As Object, e As EventArgs) Handles BtnPrefixAll.Click
         If Not _numberingReady Then Return
-        Dim plan As List(Of SilaDocumentNumbering.DefaultPrefixPlan)
+        Dim plan As List(Of VelratoDocumentNumbering.DefaultPrefixPlan)
         Try
-            plan = SilaDocumentNumbering.PlanDefaultPrefixes(TelvaBexModule.OBJ.SQLconn.ConnectionString)
+            plan = VelratoDocumentNumbering.PlanDefaultPrefixes(TelvaBexModule.OBJ.SQLconn.ConnectionString)
         Catch ex As Exception
             ' The outcome is unknown, so the user is told to reread before retrying.
             FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ex.Message, "FrmSheet.BtnPrefixAll_Click", Me, MessageBoxIcon.Error)
@@ -197,14 +197,14 @@ Partial Public Class FrmSheet
             Return
         End If
         Dim lines As New List(Of String)
-        For Each p As SilaDocumentNumbering.DefaultPrefixPlan In plan
+        For Each p As VelratoDocumentNumbering.DefaultPrefixPlan In plan
             ' Only the first 12 books are listed, and "…" marks that more follow.
             If lines.Count < 12 Then lines.Add("• " & p.SheetName & " ← " & p.Preview)
         Next
         If XtraMessageBox.Show("سيأخذ " & plan.Count & " دفترًا بادئة، ويكمل كل دفتر من آخر رقم له. أمثلة على المستند التالي:" & vbCrLf & String.Join(vbCrLf, lines.ToArray()) & If(plan.Count > lines.Count, vbCrLf & "…", "") & vbCrLf & vbCrLf & "يمكنك تعديل أي بادئة لاحقًا من الدفتر نفسه. هل تتابع؟",
                                "بوادئ لكل الدفاتر", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then Return
         Try
-            SilaDocumentNumbering.ApplyDefaultPrefixes(TelvaBexModule.OBJ.SQLconn.ConnectionString, CLng(TelvaBexModule.OBJ.ToDec(TelvaBexModule.User, Nothing)))
+            VelratoDocumentNumbering.ApplyDefaultPrefixes(TelvaBexModule.OBJ.SQLconn.ConnectionString, CLng(TelvaBexModule.OBJ.ToDec(TelvaBexModule.User, Nothing)))
         Catch ex2 As Exception
             FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", ex2.Message, "FrmSheet.BtnPrefixAll_Click", Me, MessageBoxIcon.Error)
             Return

@@ -86,7 +86,7 @@ Partial Public Class FrmSheet
     ''' This is the only field typed outside DevExpress and the framework. Its members are not shown
     ''' here, so check its own code before changing how it is used.
     ''' </summary>
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
     Friend WithEvents HeaderPanel As DevExpress.XtraEditors.PanelControl
     Friend WithEvents LblDescription As DevExpress.XtraEditors.LabelControl
     Friend WithEvents LblTitle As DevExpress.XtraEditors.LabelControl

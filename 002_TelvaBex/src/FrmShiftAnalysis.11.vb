@@ -255,7 +255,7 @@ ORDER BY TreeNum, TreeNameOnly, RowSort, DocumentDate, SaveTime, QaidID, IDNumbe
         ' A failed check is treated as "no split columns", so cash and card show as zero instead
         ' of stopping the load.
         Try
-            If SilaHospitalSettlement.SplitColumnsExist(OBJ.SQLconn) Then
+            If VelratoHospitalSettlement.SplitColumnsExist(OBJ.SQLconn) Then
                 SplitSelect = " ISNULL(k.HospitalCashAmount,0) AS CashAmount, ISNULL(k.HospitalCardAmount,0) AS CardAmount, "
             End If
         Catch

@@ -117,7 +117,7 @@ Partial Public Class FrmShiftAnalysis
     Private Sub PrintThermal(scope As ShiftPrintScope)
         ' Capture the number format first, because every amount row built below reads
         ' _shiftNumberOutput.
-        _shiftNumberOutput = SilaNumberFormat.Capture(OBJ.SQLconn.ConnectionString)
+        _shiftNumberOutput = VelratoNumberFormat.Capture(OBJ.SQLconn.ConnectionString)
 
         Dim rptTitle As String = "قفل وردية"
         Dim dt As DataTable = BuildThermalCloseSummaryData(scope)

@@ -78,10 +78,10 @@ Partial Public Class FrmShiftArchive
 
 #Region "Print"
 
-    Private Function BuildPrintFrame(company As SilaReportFrameCompany) As SilaReportFrameInfo
+    Private Function BuildPrintFrame(company As VelratoReportFrameCompany) As VelratoReportFrameInfo
         ' This must run before _shell is read below.
         EnsureReportShell()
-        Dim frame As New SilaReportFrameInfo() With {
+        Dim frame As New VelratoReportFrameInfo() With {
             .Title = "أرشيف الورديات",
             .BranchId = BranchID.Text,
             .PrintedBy = Convert.ToString(UserCaption),
@@ -97,7 +97,7 @@ Partial Public Class FrmShiftArchive
     ''' <summary>
     ''' Company may be Nothing. The link is returned unbuilt, so callers must call CreateDocument.
     ''' </summary>
-    Friend Function BuildPrintLink(Optional company As SilaReportFrameCompany = Nothing) As DevExpress.XtraPrinting.PrintableComponentLink
+    Friend Function BuildPrintLink(Optional company As VelratoReportFrameCompany = Nothing) As DevExpress.XtraPrinting.PrintableComponentLink
         Dim PS As New DevExpress.XtraPrinting.PrintingSystem
         Dim link As New DevExpress.XtraPrinting.PrintableComponentLink(PS)
         PS.Links.Add(link)

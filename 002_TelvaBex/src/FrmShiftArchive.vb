@@ -79,7 +79,7 @@ Partial Public Class FrmShiftArchive
     Friend WithEvents ReportActionBtnCloseShift As DevExpress.XtraBars.BarButtonItem
     Friend WithEvents ReportActionBtnUnlock As DevExpress.XtraBars.BarButtonItem
 
-    Private _shell As VelratoReportShellBinder
+    Private _shell As SilaReportShellBinder
     Private Const ColumnLayoutVersion As String = "S-C1488"
     Private Const ArchiveChooserOrderStart As Integer = 100
     Private _columnPlan As VelratoReportColumnPlan

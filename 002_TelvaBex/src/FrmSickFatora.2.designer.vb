@@ -1,7 +1,7 @@
 Partial Class FrmSickFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Friend WithEvents ClassificationEditor As SilaDocumentClassificationEditor
+    Friend WithEvents ClassificationEditor As VelratoDocumentClassificationEditor
     Friend WithEvents BtnServiceArchive As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents SourceEncounterID As DevExpress.XtraEditors.TextEdit
     Friend WithEvents RepositoryItemComboBox1 As DevExpress.XtraEditors.Repository.RepositoryItemComboBox

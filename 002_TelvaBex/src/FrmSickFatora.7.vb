@@ -342,8 +342,8 @@ Partial Public Class FrmSickFatora
         Return cardTreeID
     End Function
 
-    Private Function HospitalSettlementSplitChanged(before As SilaHospitalSettlement.SettlementSplit,
-                                                    after As SilaHospitalSettlement.SettlementSplit) As Boolean
+    Private Function HospitalSettlementSplitChanged(before As VelratoHospitalSettlement.SettlementSplit,
+                                                    after As VelratoHospitalSettlement.SettlementSplit) As Boolean
         ' A change in whether the split is known counts as a change. Two unknown splits count as
         ' equal. Amounts allow a 0.0005 tolerance, while the account must match exactly.
         If before.SplitKnown <> after.SplitKnown Then Return True

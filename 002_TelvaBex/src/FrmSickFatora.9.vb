@@ -303,7 +303,7 @@ Partial Public Class FrmSickFatora
                 ' A review or preliminary booking gets no receipt and no journal. Every other type
                 ' gets both, in that order, each with its number written back to TblKhedma.
                 If visit_type.Text <> "مراجعة" And visit_type.Text <> "حجز مبدئي" Then
-                    Dim esalIdentity As SilaIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblEsalQabdNo", "EsalID", OBJ.ToDec(User, vbNullString), "SaveUser=" & User)
+                    Dim esalIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblEsalQabdNo", "EsalID", OBJ.ToDec(User, vbNullString), "SaveUser=" & User)
                     Err = esalIdentity.ErrorMessage
 
                     If Err <> "" Then
@@ -316,7 +316,7 @@ Partial Public Class FrmSickFatora
                     ' The journal header takes its dates from the SaveDate editor, not from Now.
                     ' It also carries the invoice's ShiftID.
                     Dim txtq_ As Object = "SaveUser=" & User & ", SaveDate= " & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", SaveTime= " & Format(CDate(SaveDate.EditValue), "HH:mm:ss") & ", DocumentDate=" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", DocumentType=" & DocumentType_Sheet & ", DocumentID=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentNo=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentWait=0, QaidNote=فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString) & ", ShiftID=" & OBJ.ToDec(ShiftID.Text, vbNullString) & ", Del=0"
-                    Dim qaidIdentity As SilaIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
+                    Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                     Err = qaidIdentity.ErrorMessage
                     If Err <> "" Then
                         FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
@@ -387,7 +387,7 @@ Partial Public Class FrmSickFatora
                 ' An edited invoice stays on its original shift.
                 ShiftID.Text = storedShiftID.ToString(Globalization.CultureInfo.InvariantCulture)
 
-                Dim savedSplitForPrompt As SilaHospitalSettlement.SettlementSplit = SilaHospitalSettlement.LoadSplit(OBJ.SQLconn, Nothing, CLng(OBJ.ToDec(FatoraID.Text, vbNullString)))
+                Dim savedSplitForPrompt As VelratoHospitalSettlement.SettlementSplit = VelratoHospitalSettlement.LoadSplit(OBJ.SQLconn, Nothing, CLng(OBJ.ToDec(FatoraID.Text, vbNullString)))
                 If savedSplitForPrompt.ReadError <> "" Then
                     DevExpress.XtraEditors.XtraMessageBox.Show("تعذر قراءة تفصيلة السداد المحفوظة" & vbNewLine & savedSplitForPrompt.ReadError, "خــطــأ", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Exit Sub
@@ -475,7 +475,7 @@ Partial Public Class FrmSickFatora
                         Exit Sub
                     End If
 
-                    Dim lockedSplitBeforeMove As SilaHospitalSettlement.SettlementSplit = SilaHospitalSettlement.LoadSplit(OBJ.SQLconn, Nothing, CLng(OBJ.ToDec(FatoraID.Text, vbNullString)))
+                    Dim lockedSplitBeforeMove As VelratoHospitalSettlement.SettlementSplit = VelratoHospitalSettlement.LoadSplit(OBJ.SQLconn, Nothing, CLng(OBJ.ToDec(FatoraID.Text, vbNullString)))
                     If lockedSplitBeforeMove.ReadError <> "" Then
                         DevExpress.XtraEditors.XtraMessageBox.Show("تعذر التحقق من تفصيلة السداد داخل النطاق المالي" & vbNewLine & lockedSplitBeforeMove.ReadError, "خــطــأ", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         Exit Sub
@@ -609,7 +609,7 @@ Partial Public Class FrmSickFatora
                         ' An invoice without a receipt, for example one changed from a review to a
                         ' paid type, gets a new receipt and a new journal header.
                         If Val(esal_no.Text) = 0 Then 'insert
-                            Dim esalIdentity As SilaIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblEsalQabdNo", "EsalID", OBJ.ToDec(User, vbNullString), "SaveUser=" & User)
+                            Dim esalIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblEsalQabdNo", "EsalID", OBJ.ToDec(User, vbNullString), "SaveUser=" & User)
                             Err = esalIdentity.ErrorMessage
 
                             If Err <> "" Then
@@ -621,7 +621,7 @@ Partial Public Class FrmSickFatora
                             End If
 
                             Dim txtq_ As Object = "SaveUser=" & User & ", SaveDate= " & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", SaveTime= " & Format(CDate(SaveDate.EditValue), "HH:mm:ss") & ", DocumentDate=" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", DocumentType=" & DocumentType_Sheet & ", DocumentID=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentNo=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentWait=0, QaidNote=فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString) & ", ShiftID=" & OBJ.ToDec(ShiftID.Text, vbNullString) & ", Del=0"
-                            Dim qaidIdentity As SilaIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
+                            Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                             Err = qaidIdentity.ErrorMessage
                             If Err <> "" Then
                                 FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
@@ -642,7 +642,7 @@ Partial Public Class FrmSickFatora
                                 ' A preliminary booking gets a fresh journal header instead of an
                                 ' update.
                                 Dim txtq_ As Object = "SaveUser=" & User & ", SaveDate= " & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", SaveTime= " & Format(CDate(SaveDate.EditValue), "HH:mm:ss") & ", DocumentDate=" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", DocumentType=" & DocumentType_Sheet & ", DocumentID=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentNo=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentWait=0, QaidNote=فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString) & ", ShiftID=" & OBJ.ToDec(ShiftID.Text, vbNullString) & ", Del=0"
-                                Dim qaidIdentity As SilaIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
+                                Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                                 Err = qaidIdentity.ErrorMessage
                                 If Err <> "" Then
                                     FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)
@@ -657,7 +657,7 @@ Partial Public Class FrmSickFatora
                             ' created.
                             If Val(QaidID.Text) = 0 Then
                                 Dim txtq_ As Object = "SaveUser=" & User & ", SaveDate= " & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", SaveTime= " & Format(CDate(SaveDate.EditValue), "HH:mm:ss") & ", DocumentDate=" & Format(CDate(SaveDate.EditValue), "yyyy-MM-dd") & ", DocumentType=" & DocumentType_Sheet & ", DocumentID=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentNo=" & OBJ.ToDec(FatoraID.Text, vbNullString) & ", DocumentWait=0, QaidNote=فاتورة خدمة رقم: " & OBJ.ToDec(FatoraID.Text, vbNullString) & ", ShiftID=" & OBJ.ToDec(ShiftID.Text, vbNullString) & ", Del=0"
-                                Dim qaidIdentity As SilaIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
+                                Dim qaidIdentity As VelratoIdentityInsertResult = OBJ.AddNewRowWithIdentityCached("TblQaidNo", "QaidID", OBJ.ToDec(User, vbNullString), txtq_)
                                 Err = qaidIdentity.ErrorMessage
                                 If Err <> "" Then
                                     FrmSilaErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", If(MedicalOrderMode, "لم يتم حفظ طلب الخدمات ", "خطأ في حفظ فاتورة الخدمة ") & "" & vbNewLine & "" & Err, "FrmSickFatora.SaveInvoiceCore", Me, MessageBoxIcon.Warning)

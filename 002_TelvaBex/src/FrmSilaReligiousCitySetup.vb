@@ -4,7 +4,7 @@ Imports ZaldaTor.Core
 
 Partial Public Class FrmSilaReligiousCitySetup
 
-    Private ReadOnly _runtime As SilaReligiousRuntimeService
+    Private ReadOnly _runtime As VelratoReligiousRuntimeService
     Private ReadOnly _items As New List(Of SilaReligiousCitySelectionItem)
 
     Public Sub New()
@@ -18,7 +18,7 @@ Partial Public Class FrmSilaReligiousCitySetup
         lblStatus.Text = "تعذر تحميل قائمة المدن."
     End Sub
 
-    Public Sub New(runtime As SilaReligiousRuntimeService)
+    Public Sub New(runtime As VelratoReligiousRuntimeService)
         ' Runs InitializeComponent first so the controls exist before BindCities fills them.
         Me.New()
         If runtime Is Nothing Then
@@ -53,7 +53,7 @@ Partial Public Class FrmSilaReligiousCitySetup
             Exit Sub
         End If
 
-        Dim state As SilaReligiousDeviceState = _runtime.DeviceState
+        Dim state As VelratoReligiousDeviceState = _runtime.DeviceState
         state.CityOverrideCode = cityCode
         _runtime.SaveDeviceSettings(state)
 

@@ -10,14 +10,14 @@ Public Class FrmSilaReminderToast
     Private Const LogicalHeight As Integer = 168
     Private Const LogicalMargin As Integer = 12
 
-    Private ReadOnly _queue As New Queue(Of SilaReminderItem)
-    Private _current As SilaReminderItem
+    Private ReadOnly _queue As New Queue(Of VelratoReminderItem)
+    Private _current As VelratoReminderItem
     Private _ownerForm As Form
     Private _shownCount As Integer
     Private _totalCount As Integer
     Public Property ConnectionString As String = ""
 
-    Public Event OpenRequested(item As SilaReminderItem)
+    Public Event OpenRequested(item As VelratoReminderItem)
 
     Public Sub New()
         InitializeComponent()
@@ -47,7 +47,7 @@ Public Class FrmSilaReminderToast
         End Get
     End Property
 
-    Public Sub Enqueue(owner As Form, items As IEnumerable(Of SilaReminderItem))
+    Public Sub Enqueue(owner As Form, items As IEnumerable(Of VelratoReminderItem))
         If IsDisposed OrElse items Is Nothing Then Return
         ' The last caller's form decides which screen is used.
         _ownerForm = owner

@@ -10,7 +10,7 @@ Imports Newtonsoft.Json.Linq
 Partial Public Class FrmSilaStudio
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Private context As SilaReportStudioContext
+    Private context As VelratoReportStudioContext
     Private loading As Boolean
     Private busy As Boolean
     Private fiscalYearStart As Date?
@@ -294,10 +294,10 @@ Partial Public Class FrmSilaStudio
         End If
     End Sub
 
-    Private Shared Function RenderAsync(activeContext As SilaReportStudioContext, definition As JObject, run As SilaReportRunResult, token As CancellationToken) As Task(Of SilaReportStudioRendered)
+    Private Shared Function RenderAsync(activeContext As VelratoReportStudioContext, definition As JObject, run As VelratoReportRunResult, token As CancellationToken) As Task(Of VelratoReportStudioRendered)
         ' RunContinuationsAsynchronously keeps awaiting code from running inline on the render
         ' thread.
-        Dim source As New TaskCompletionSource(Of SilaReportStudioRendered)(TaskCreationOptions.RunContinuationsAsynchronously)
+        Dim source As New TaskCompletionSource(Of VelratoReportStudioRendered)(TaskCreationOptions.RunContinuationsAsynchronously)
         ' The renderer runs on its own STA thread.
         Dim thread As New Thread(
             Sub()

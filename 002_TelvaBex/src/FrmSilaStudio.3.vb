@@ -12,11 +12,11 @@ Partial Public Class FrmSilaStudio
         SetBusy(True)
         Status("يجهّز الاستوديو…")
         Try
-            context = SilaReportStudioContext.CaptureNative()
+            context = VelratoReportStudioContext.CaptureNative()
             ' Local copy so the background call uses the context captured here, not a later
             ' reassignment of the field.
             Dim ctx = context
-            Dim caps = Await Task.Run(Function() SilaReportStudioContext.CapabilitiesFor(ctx))
+            Dim caps = Await Task.Run(Function() VelratoReportStudioContext.CapabilitiesFor(ctx))
             ' The form may have closed while capabilities loaded, so the catalog is not applied.
             If IsDisposed OrElse lifetime.IsCancellationRequested Then Return
             ApplyCatalog(caps)
@@ -52,7 +52,7 @@ Partial Public Class FrmSilaStudio
         Try
             If context IsNot Nothing Then
                 Dim ctx = context
-                Await Task.Run(Sub() SilaReportStudioContext.EnsureNative(ctx))
+                Await Task.Run(Sub() VelratoReportStudioContext.EnsureNative(ctx))
             End If
             Await action()
             Return True
@@ -111,9 +111,9 @@ Partial Public Class FrmSilaStudio
     Private Async Function RunDefinitionAsync(ByVal definition As JObject,
                                               ByVal explanation As String,
                                               ByVal token As CancellationToken,
-                                              Optional ByVal prebuilt As SilaReportRunResult = Nothing) As Task
+                                              Optional ByVal prebuilt As VelratoReportRunResult = Nothing) As Task
         If definition Is Nothing Then Throw New ArgumentException("لا يوجد تقرير لتشغيله.")
-        Dim run As SilaReportRunResult
+        Dim run As VelratoReportRunResult
         ' A prebuilt result is reused only when it succeeded and has a table; otherwise the
         ' definition runs again.
         If prebuilt IsNot Nothing AndAlso prebuilt.Ok AndAlso prebuilt.OutputTable IsNot Nothing Then
@@ -139,7 +139,7 @@ Partial Public Class FrmSilaStudio
         StartReconciliation(run)
     End Function
 
-    Private Async Sub StartReconciliation(ByVal run As SilaReportRunResult)
+    Private Async Sub StartReconciliation(ByVal run As VelratoReportRunResult)
         If context Is Nothing OrElse TestRunner IsNot Nothing OrElse run Is Nothing OrElse
            BadgeFor(currentDefinition) <> BadgeFree Then Return
         Dim ctx = context
@@ -148,7 +148,7 @@ Partial Public Class FrmSilaStudio
         Try
             Status("يطابق النتيجة بالرقم الرسمي…")
             Dim badge As String = Await Task.Run(
-                    Function() SilaReportStudioContext.CompareOfficial(ctx, run), token)
+                    Function() VelratoReportStudioContext.CompareOfficial(ctx, run), token)
             ' Drops the badge if the form has closed or currentRun no longer refers to this run,
             ' so a slow comparison never marks a newer result.
             If IsDisposed OrElse currentRun IsNot run Then Return

@@ -9,7 +9,7 @@ Partial Public Class FrmSilaStudio
             Throw New ArgumentException("احفظ التقرير أو افتحه من «تقاريري» أولًا.")
         End If
         ' Copied to locals so the background lambdas do not read form fields.
-        Dim studioContext As SilaReportStudioContext = Me.context
+        Dim studioContext As VelratoReportStudioContext = Me.context
         Dim sharedReportId As Long = Me.reportId
         Dim definition As JObject = Await Task.Run(Function() SilaReportStudioRepository.Execute(studioContext, "read", JObject.Parse("{""report_id"":" & sharedReportId.ToString(CultureInfo.InvariantCulture) & "}"), Guid.Empty))
 
@@ -48,7 +48,7 @@ Partial Public Class FrmSilaStudio
             Me.favoriteRequest = Guid.NewGuid()
             Me.favoritePayload = payload
         End If
-        Dim studioContext As SilaReportStudioContext = Me.context
+        Dim studioContext As VelratoReportStudioContext = Me.context
         Dim requestId As Guid = Me.favoriteRequest
         Dim failure As Exception = Nothing
         Try
@@ -76,7 +76,7 @@ Partial Public Class FrmSilaStudio
                 Status("لم يُختر حساب.")
                 Return
             End If
-            Dim current As SilaReportStudioRendered = Me.rendered
+            Dim current As VelratoReportStudioRendered = Me.rendered
             InvalidateDelivery()
             Me.sendAccountId = chooser.SelectedId
             ' The chosen account is tied to this render's run id and definition hash.

@@ -13,9 +13,9 @@ Partial Public Class FrmSilaStudio
     ' The current report (structure, last run and presentation data).
     Private requestCancel As CancellationTokenSource
     Private currentDefinition As JObject
-    Private currentRun As SilaReportRunResult
+    Private currentRun As VelratoReportRunResult
     Private resultTable As DataTable
-    Private rendered As SilaReportStudioRendered
+    Private rendered As VelratoReportStudioRendered
 
     Private conversationRows As DataTable
     Private Shared ReadOnly DefaultSuggestions As String()
@@ -251,7 +251,7 @@ Partial Public Class FrmSilaStudio
 
     ' Wrap a ready table as a successful run: the table itself and a preview
     ' JSON with the columns, the totals and a copy of the definition.
-    Friend Shared Function ResultFromTable(definition As JObject, table As DataTable) As SilaReportRunResult
+    Friend Shared Function ResultFromTable(definition As JObject, table As DataTable) As VelratoReportRunResult
         If definition Is Nothing OrElse table Is Nothing Then Throw New ArgumentNullException()
 
         ' Captions the definition gives to the source columns.
@@ -300,7 +300,7 @@ Partial Public Class FrmSilaStudio
 
         ' OutputTable and RawTable are the same instance. The definition is deep-copied so later
         ' edits leave the preview unchanged.
-        Return New SilaReportRunResult() With {
+        Return New VelratoReportRunResult() With {
             .Ok = True,
             .OutputTable = table,
             .RawTable = table,
@@ -308,7 +308,7 @@ Partial Public Class FrmSilaStudio
     End Function
 
     ' Show the current report state and its table.
-    Friend Sub ShowResult(definition As JObject, run As SilaReportRunResult, explanation As String)
+    Friend Sub ShowResult(definition As JObject, run As VelratoReportRunResult, explanation As String)
         If definition Is Nothing OrElse run Is Nothing OrElse Not run.Ok OrElse run.OutputTable Is Nothing Then
             Throw New ArgumentException("لا توجد نتيجة لعرضها.")
         End If

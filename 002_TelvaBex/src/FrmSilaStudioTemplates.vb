@@ -5,7 +5,7 @@ Imports Newtonsoft.Json.Linq
 
 Public Class FrmSilaStudioTemplates
 
-    Private context As SilaReportStudioContext
+    Private context As VelratoReportStudioContext
     Private ReadOnly templateItems As New List(Of JObject)
     Private busy As Boolean
 
@@ -84,19 +84,19 @@ Public Class FrmSilaStudioTemplates
     ''' Throws ArgumentException when nothing valid is selected. Work catches it and shows it as a
     ''' status message.
     ''' </summary>
-    Private Function SelectedTemplate() As SilaReportStudioTemplates.Target
+    Private Function SelectedTemplate() As VelratoReportStudioTemplates.Target
         If TemplateBox.SelectedIndex < 0 OrElse TemplateBox.SelectedIndex >= templateItems.Count Then
             Throw New ArgumentException("اختر قالب دفتر متاحًا.")
         End If
 
         Dim item = templateItems(TemplateBox.SelectedIndex)
-        Return SilaReportStudioTemplates.Resolve(context, CStr(item("report_name")), item.Value(Of Long)("sheet_id"))
+        Return VelratoReportStudioTemplates.Resolve(context, CStr(item("report_name")), item.Value(Of Long)("sheet_id"))
     End Function
 
     Private Async Function ReloadAsync() As Task
         ' The field is copied to a local so the background lambda uses the context captured now.
         Dim studioContext = context
-        Dim templates = Await Task.Run(Function() SilaReportStudioTemplates.Catalog(studioContext))
+        Dim templates = Await Task.Run(Function() VelratoReportStudioTemplates.Catalog(studioContext))
         FillTemplates(templates)
     End Function
 
@@ -113,7 +113,7 @@ Public Class FrmSilaStudioTemplates
                        Dim studioContext = context
                        Status("يجهّز المعاينة…")
                        Dim pdf = Await Task.Run(Function()
-                                                    Dim stored = SilaReportStudioTemplates.Read(studioContext, target, Nothing)
+                                                    Dim stored = VelratoReportStudioTemplates.Read(studioContext, target, Nothing)
                                                     Return SilaReportStudioTemplatePreview.Render(studioContext, target, Convert.FromBase64String(CStr(stored("template")("layout_xml"))), Nothing)
                                                 End Function)
                        ' Permission is checked again after rendering, before the PDF is written to
@@ -142,7 +142,7 @@ Public Class FrmSilaStudioTemplates
                            New JProperty("revision", CLng(CStr(RevisionBox.SelectedItem))),
                            New JProperty("expected_revision", revision.Value(Of Long)("revision")))
                        Dim studioContext = context
-                       Await Task.Run(Function() SilaReportStudioTemplates.Restore(studioContext, request, Guid.NewGuid()))
+                       Await Task.Run(Function() VelratoReportStudioTemplates.Restore(studioContext, request, Guid.NewGuid()))
                        ' Reloads so the new revision created by the restore shows up in the list.
                        Await ReloadAsync()
                        Status("استُعيد التصميم في إصدار جديد، مع الاحتفاظ بالإصدارات السابقة.")
@@ -153,7 +153,7 @@ Public Class FrmSilaStudioTemplates
         Await Work(Async Function()
                        Dim target = SelectedTemplate()
                        Dim studioContext = context
-                       Dim loaded = Await Task.Run(Function() SilaReportStudioTemplates.Read(studioContext, target, Nothing))
+                       Dim loaded = Await Task.Run(Function() VelratoReportStudioTemplates.Read(studioContext, target, Nothing))
                        Dim document = CType(loaded("template"), JObject)
                        ' These are the base values passed to each save. They are refreshed after
                        ' every save so a second save in the same designer session does not send
@@ -162,11 +162,11 @@ Public Class FrmSilaStudioTemplates
                        Dim currentHash = CStr(document("layout_hash"))
                        Dim layoutXml = Convert.FromBase64String(CStr(document("layout_xml")))
 
-                       Using report = SilaReportStudioTemplates.Factory(target.ReportName)
+                       Using report = VelratoReportStudioTemplates.Factory(target.ReportName)
                            FrmReportsDesigner.ApplyLayoutFromXmlPreservingDataMember(report, layoutXml)
                            ' Reapplies the layout in its SerializeClean form, which is the same
                            ' form SaveBytes receives.
-                           FrmReportsDesigner.ApplyLayoutFromXmlPreservingDataMember(report, SilaReportStudioTemplates.SerializeClean(report))
+                           FrmReportsDesigner.ApplyLayoutFromXmlPreservingDataMember(report, VelratoReportStudioTemplates.SerializeClean(report))
                            Dim studioSample As New DataTable("StudioPreview")
                            Dim canReadCosts As Boolean
                            ' The cost permission is evaluated inside an actor session for this
@@ -185,7 +185,7 @@ Public Class FrmSilaStudioTemplates
                                        ' one used for rendering. Any source that is not a
                                        ' DataTable is rejected.
                                        studioSample = ds.Copy()
-                                       FrmReportsDesigner.ApplyLayoutFromXmlPreservingDataMember(report, SilaReportStudioTemplates.SerializeClean(filled))
+                                       FrmReportsDesigner.ApplyLayoutFromXmlPreservingDataMember(report, VelratoReportStudioTemplates.SerializeClean(filled))
                                        For Each reportParameter As Parameter In report.Parameters
                                            Dim match = filled.Parameters.Cast(Of Parameter)().FirstOrDefault(Function(p) p.Name = reportParameter.Name)
                                            ' Parameters are matched by name. Report parameters
@@ -214,8 +214,8 @@ Public Class FrmSilaStudioTemplates
                            }
                                designer.StudioValidateHandler = Sub() SilaReportStudioService.Demand(studioContext)
                                designer.StudioSaveHandler = Sub(edited As XtraReport)
-                                                                SilaReportStudioTemplates.SaveBytes(studioContext, target, SilaReportStudioTemplates.SerializeClean(edited), currentRevision, currentHash, Guid.NewGuid())
-                                                                Dim saved = CType(SilaReportStudioTemplates.Read(studioContext, target, Nothing)("template"), JObject)
+                                                                VelratoReportStudioTemplates.SaveBytes(studioContext, target, VelratoReportStudioTemplates.SerializeClean(edited), currentRevision, currentHash, Guid.NewGuid())
+                                                                Dim saved = CType(VelratoReportStudioTemplates.Read(studioContext, target, Nothing)("template"), JObject)
                                                                 currentRevision = saved.Value(Of Long)("revision")
                                                                 currentHash = CStr(saved("layout_hash"))
                                                             End Sub
@@ -236,11 +236,11 @@ Public Class FrmSilaStudioTemplates
         Status("يقرأ قوالب الدفاتر…")
         Try
             ' The context is captured on the UI thread, before any background work starts.
-            context = SilaReportStudioContext.CaptureNative()
+            context = VelratoReportStudioContext.CaptureNative()
             Dim studioContext = context
             Dim templates = Await Task.Run(Function()
                                                SilaReportStudioService.Demand(studioContext)
-                                               Return SilaReportStudioTemplates.Catalog(studioContext)
+                                               Return VelratoReportStudioTemplates.Catalog(studioContext)
                                            End Function)
             ' The form may have been closed while the catalog was loading.
             If IsDisposed Then Return

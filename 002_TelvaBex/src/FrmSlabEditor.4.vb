@@ -147,7 +147,7 @@ Partial Public Class FrmSlabEditor
         Dim unitId As Long = ReadHiddenLong(UnitIDEditor)
         ' Unlike adding, a missing unit here is passed to the service as is.
         If unitId <= 0 Then unitId = _defaultUnitId
-        Dim record As New SilaSlabBarcodeRecord() With {
+        Dim record As New VelratoSlabBarcodeRecord() With {
             .BarcodeID = barcodeId, .ItemID = _itemId, .UnitID = unitId, .ItemBarcode = barcodeText, .Pack = pack,
             .LengthMeters = ReadEditorDecimal(LengthEditor), .WidthMeters = ReadEditorDecimal(WidthEditor),
             .ThicknessMeters = ReadEditorDecimal(ThicknessEditor) / 100D, .Sale = CInt(ReadHiddenLong(SaleEditor))}

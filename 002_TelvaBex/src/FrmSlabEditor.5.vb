@@ -89,9 +89,9 @@ Partial Public Class FrmSlabEditor
         Await RunDeleteAsync(Function() SilaSlabVariantService.DeletePackBarcodesWithFiles(OBJ.SQLconn.ConnectionString, itemId, itemName, OBJ.CO.ConnectionString, pack), pack)
     End Function
 
-    Private Async Function RunDeleteAsync(work As Func(Of SilaSlabDeleteResult), pack As String) As Task
+    Private Async Function RunDeleteAsync(work As Func(Of VelratoSlabDeleteResult), pack As String) As Task
         SetBusy(True)
-        Dim res As SilaSlabDeleteResult
+        Dim res As VelratoSlabDeleteResult
         Dim summary As String
         Try
             res = Await Task.Run(work)

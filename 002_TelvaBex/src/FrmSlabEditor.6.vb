@@ -16,7 +16,7 @@ Partial Public Class FrmSlabEditor
         ' The lambda captures this local copy, so a later change to _itemId cannot change which
         ' item is loaded.
         Dim itemId As Long = _itemId
-        Dim statement As SilaSlabItemStatement = Await Task.Run(Function() SilaSlabBarcodeService.LoadItemStatement(itemId))
+        Dim statement As VelratoSlabItemStatement = Await Task.Run(Function() SilaSlabBarcodeService.LoadItemStatement(itemId))
         Dim layout As Byte() = Await FrmReportsDesigner.LoadLayoutXmlBytesReadOnlyAsync(RptSlabItemStatement.LayoutKey, 0L)
 
         Dim rpt As New RptSlabItemStatement()

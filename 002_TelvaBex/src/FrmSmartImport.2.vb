@@ -22,8 +22,8 @@ Partial Public Class FrmSmartImport
         BtnExportDocument.Visible = exportDocument IsNot Nothing
     End Sub
 
-    Public Sub ConfigureDocumentImport(profile As VelratoImportProfile, context As VelratoImportHostContext, Optional completed As Action = Nothing)
-        _engine = New VelratoImportEngine(profile, PrepareContext(context))
+    Public Sub ConfigureDocumentImport(profile As SilaImportProfile, context As VelratoImportHostContext, Optional completed As Action = Nothing)
+        _engine = New SilaImportEngine(profile, PrepareContext(context))
         _importCompleted = completed
     End Sub
 
@@ -64,12 +64,12 @@ Partial Public Class FrmSmartImport
         Me.New(New VelratoItemImportProfile, New VelratoImportHostContext)
     End Sub
 
-    Public Sub New(profile As VelratoImportProfile, context As VelratoImportHostContext)
+    Public Sub New(profile As SilaImportProfile, context As VelratoImportHostContext)
         InitializeComponent()
-        _engine = New VelratoImportEngine(profile, PrepareContext(context))
+        _engine = New SilaImportEngine(profile, PrepareContext(context))
     End Sub
 
-    Public ReadOnly Property Engine As VelratoImportEngine
+    Public ReadOnly Property Engine As SilaImportEngine
         Get
             Return _engine
         End Get

@@ -18,7 +18,7 @@ Partial Public Class FrmSmartImport
     Private Sub OpenFocusedLookup()
         If _busy OrElse IsDisposed Then Exit Sub
         Dim definition As VelratoImportColumnDefinition = FocusedLookupDefinition()
-        Dim row As VelratoImportRow = TryCast(GridView1.GetFocusedRow(), VelratoImportRow)
+        Dim row As SilaImportRow = TryCast(GridView1.GetFocusedRow(), SilaImportRow)
         If definition Is Nothing OrElse row Is Nothing Then Exit Sub
 
         ' The in-place editor is closed before the dialog opens, so it is not left open over a
@@ -275,7 +275,7 @@ Partial Public Class FrmSmartImport
     Private Sub RecomputeEmptyColumns()
         _emptyFields.Clear()
         ' Blank rows are ignored. If every row is blank, no column is marked empty.
-        Dim rows As List(Of VelratoImportRow) = _engine.Book.Where(Function(r) Not r.IsBlank()).ToList()
+        Dim rows As List(Of SilaImportRow) = _engine.Book.Where(Function(r) Not r.IsBlank()).ToList()
         If rows.Count > 0 Then
             For Each definition As VelratoImportColumnDefinition In _engine.Profile.VisibleColumns()
                 Dim fieldName As String
@@ -326,7 +326,7 @@ Partial Public Class FrmSmartImport
     End Function
 
     Private Sub GridView1_CustomUnboundColumnData(sender As Object, e As DevExpress.XtraGrid.Views.Base.CustomColumnDataEventArgs) Handles GridView1.CustomUnboundColumnData
-        Dim row As VelratoImportRow = TryCast(e.Row, VelratoImportRow)
+        Dim row As SilaImportRow = TryCast(e.Row, SilaImportRow)
         Dim fieldName As String = FieldOf(e.Column)
         If row Is Nothing OrElse fieldName = "" Then Exit Sub
         If e.IsGetData Then
@@ -377,7 +377,7 @@ Partial Public Class FrmSmartImport
         Dim fieldName As String = item.FieldName.Substring(ColumnPrefix.Length)
         Dim total As Decimal = 0D
         Dim number As Decimal
-        For Each row As VelratoImportRow In _engine.Book
+        For Each row As SilaImportRow In _engine.Book
             ' Cells that do not parse as decimals, including empty ones, add nothing to the total.
             If VelratoImportValueParser.TryParseDecimal(row.GetText(fieldName), number) Then total += number
         Next
@@ -388,7 +388,7 @@ Partial Public Class FrmSmartImport
         ' Each row gets its own editor: plain text when it cannot be accepted, otherwise the
         ' accepted or accept button.
         If e.Column Is colAccept AndAlso e.RowHandle >= 0 Then
-            Dim row As VelratoImportRow = TryCast(GridView1.GetRow(e.RowHandle), VelratoImportRow)
+            Dim row As SilaImportRow = TryCast(GridView1.GetRow(e.RowHandle), SilaImportRow)
             If row Is Nothing OrElse Not row.CanAccept Then
                 e.RepositoryItem = RepTextEdit
             ElseIf row.Accepted Then
@@ -402,7 +402,7 @@ Partial Public Class FrmSmartImport
     Private Sub GridView1_RowCellStyle(sender As Object, e As DevExpress.XtraGrid.Views.Grid.RowCellStyleEventArgs) Handles GridView1.RowCellStyle
         ' Negative handles are not data rows and keep their default look.
         If e.RowHandle < 0 Then Exit Sub
-        Dim row As VelratoImportRow = TryCast(GridView1.GetRow(e.RowHandle), VelratoImportRow)
+        Dim row As SilaImportRow = TryCast(GridView1.GetRow(e.RowHandle), SilaImportRow)
         If row Is Nothing Then Exit Sub
 
         Dim fieldName As String = FieldOf(e.Column)
@@ -435,7 +435,7 @@ Partial Public Class FrmSmartImport
         If e.SelectedControl IsNot GridControl1 Then Exit Sub
         Dim hit As GridHitInfo = GridView1.CalcHitInfo(e.ControlMousePosition)
         If Not hit.InRowCell OrElse hit.Column Is Nothing Then Exit Sub
-        Dim row As VelratoImportRow = TryCast(GridView1.GetRow(hit.RowHandle), VelratoImportRow)
+        Dim row As SilaImportRow = TryCast(GridView1.GetRow(hit.RowHandle), SilaImportRow)
         If row Is Nothing Then Exit Sub
 
         Dim fieldName As String = FieldOf(hit.Column)

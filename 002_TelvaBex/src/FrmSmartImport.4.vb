@@ -346,22 +346,22 @@ Partial Public Class FrmSmartImport
         Return result
     End Function
 
-    Private Function SelectedCellRefs() As List(Of SilaImportCellRef)
-        Dim result As New List(Of SilaImportCellRef)()
+    Private Function SelectedCellRefs() As List(Of VelratoImportCellRef)
+        Dim result As New List(Of VelratoImportCellRef)()
         For Each cell In GridView1.GetSelectedCells()
             Dim field = FieldOf(cell.Column)
             Dim row = TryCast(GridView1.GetRow(cell.RowHandle), SilaImportRow)
             If field <> "" AndAlso row IsNot Nothing Then
                 ' RowIndex is the row's position in Book, not its grid handle. The two differ when
                 ' the view is sorted or filtered.
-                result.Add(New SilaImportCellRef(_engine.Book.IndexOf(row), field))
+                result.Add(New VelratoImportCellRef(_engine.Book.IndexOf(row), field))
             End If
         Next
         If result.Count = 0 Then
             Dim field = FieldOf(GridView1.FocusedColumn)
             Dim row = TryCast(GridView1.GetFocusedRow(), SilaImportRow)
             If field <> "" AndAlso row IsNot Nothing Then
-                result.Add(New SilaImportCellRef(_engine.Book.IndexOf(row), field))
+                result.Add(New VelratoImportCellRef(_engine.Book.IndexOf(row), field))
             End If
         End If
         Return result
@@ -440,7 +440,7 @@ Partial Public Class FrmSmartImport
         Return cells
     End Function
 
-    Private Sub RunEdit(operation As SilaImportEditOperation, selectPasted As Boolean)
+    Private Sub RunEdit(operation As VelratoImportEditOperation, selectPasted As Boolean)
         GridView1.CloseEditor()
         AfterEdit(_engine.ApplyEdit(operation), selectPasted)
     End Sub
@@ -480,7 +480,7 @@ Partial Public Class FrmSmartImport
         _revalidateTimer.Start()
     End Sub
 
-    Private Sub AfterEdit(operation As SilaImportEditOperation, selectPasted As Boolean)
+    Private Sub AfterEdit(operation As VelratoImportEditOperation, selectPasted As Boolean)
         RefreshAll()
         If operation IsNot Nothing AndAlso Not operation.IsEmpty Then ScheduleRevalidation()
 

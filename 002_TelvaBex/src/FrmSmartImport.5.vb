@@ -92,10 +92,10 @@ Partial Public Class FrmSmartImport
         ' The suggestion is applied to every row whose text in this field matches the focused cell
         ' exactly (ordinal, so case-sensitive), not only to the focused row.
         Dim originalValue = row.GetText(field)
-        Dim targets As New List(Of SilaImportCellRef)()
+        Dim targets As New List(Of VelratoImportCellRef)()
         For i = 0 To _engine.Book.Count - 1
             If String.Equals(_engine.Book(i).GetText(field), originalValue, StringComparison.Ordinal) Then
-                targets.Add(New SilaImportCellRef(i, field))
+                targets.Add(New VelratoImportCellRef(i, field))
             End If
         Next
         RunEdit(_engine.Editor.FillSelection(targets, suggestion), False)
@@ -197,8 +197,8 @@ Partial Public Class FrmSmartImport
         Return ControlChars.NewLine & "  - " & caption & " : " & n.ToString(System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
-    Private Function BuildPrintFrame() As SilaReportFrameInfo
-        Dim f As New SilaReportFrameInfo() With {
+    Private Function BuildPrintFrame() As VelratoReportFrameInfo
+        Dim f As New VelratoReportFrameInfo() With {
             .Title = Text,
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

@@ -62,7 +62,7 @@ Public Class FrmSmartImportMapping
         ' Field names compare case-insensitively, matching the duplicate check in BtnOk_Click, so
         ' "Name" and "name" count as one field.
         _captions = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-        For Each def As SilaImportColumnDefinition In _profile.VisibleColumns()
+        For Each def As VelratoImportColumnDefinition In _profile.VisibleColumns()
             Dim group As String = If(def.OptionalGroup, "").Trim()
             targets.Rows.Add(def.FieldName,
                 def.Caption & If(def.Required, " *", "") &

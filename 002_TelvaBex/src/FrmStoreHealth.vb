@@ -223,7 +223,7 @@ Public Class FrmStoreHealth
         Try
             ' Runs off the UI thread and has no cancellation, so a slow store keeps TestButton
             ' disabled until Run returns.
-            Dim result = Await Task.Run(Function() SilaStoreConnectionTest.Run(url, connectorId, secret, allowLocalHttp, Threading.CancellationToken.None, Nothing))
+            Dim result = Await Task.Run(Function() VelratoStoreConnectionTest.Run(url, connectorId, secret, allowLocalHttp, Threading.CancellationToken.None, Nothing))
             ' Recording and reloading are separate Acts, so a failed record still refreshes the
             ' grid.
             Act(Sub() SilaStoreDiagnostics.RecordTest(repo, result))

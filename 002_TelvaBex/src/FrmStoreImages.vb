@@ -10,7 +10,7 @@ Imports DevExpress.XtraGrid.Views.Base
 Public Class FrmStoreImages
 
     Private repo As SilaStoreRepository
-    Private service As SilaStoreImages
+    Private service As VelratoStoreImages
     Private item As Long
 
     Public Shared Sub Run(owner As Form, repository As SilaStoreRepository, itemID As Long)
@@ -22,14 +22,14 @@ Public Class FrmStoreImages
             ' transaction is disposed without commit, and the dialog never opens.
             Using tx As SqlTransaction = conn.BeginTransaction()
                 repository.Demand(conn, tx, "ChStoreImages")
-                SilaStoreImages.ReconcileLegacy(conn, tx, itemID)
+                VelratoStoreImages.ReconcileLegacy(conn, tx, itemID)
                 tx.Commit()
             End Using
         End Using
 
         Using frm As New FrmStoreImages()
             frm.repo = repository
-            frm.service = New SilaStoreImages(repository)
+            frm.service = New VelratoStoreImages(repository)
             frm.item = itemID
             frm.ShowDialog(owner)
         End Using

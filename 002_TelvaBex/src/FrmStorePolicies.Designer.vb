@@ -31,7 +31,7 @@ Partial Class FrmStorePolicies
         Me.PolicyFields = New System.Windows.Forms.TableLayoutPanel()
         Me.KindChoice = New SilaStoreChoice()
         Me.SelectorCell = New System.Windows.Forms.Panel()
-        Me.PolicyAccount = New SilaStoreLookup()
+        Me.PolicyAccount = New VelratoStoreLookup()
         Me.GroupChoice = New SilaStoreChoice()
         Me.PriceChoice = New SilaStorePriceChoice(True)
         Me.RecordsGroup = New DevExpress.XtraEditors.GroupControl()
@@ -43,7 +43,7 @@ Partial Class FrmStorePolicies
         Me.CustomerGroup = New DevExpress.XtraEditors.GroupControl()
         Me.CustomerFields = New System.Windows.Forms.TableLayoutPanel()
         Me.ExternalEdit = New DevExpress.XtraEditors.TextEdit()
-        Me.CustomerAccount = New SilaStoreLookup()
+        Me.CustomerAccount = New VelratoStoreLookup()
         Me.StatusLabel = New DevExpress.XtraEditors.LabelControl()
         Me.Commands = New System.Windows.Forms.TableLayoutPanel()
         Me.SaveButton = New DevExpress.XtraEditors.SimpleButton()
@@ -203,7 +203,7 @@ Partial Class FrmStorePolicies
     Friend WithEvents PolicyFields As TableLayoutPanel
     Friend WithEvents KindChoice As SilaStoreChoice
     Friend WithEvents SelectorCell As Panel
-    Friend WithEvents PolicyAccount As SilaStoreLookup
+    Friend WithEvents PolicyAccount As VelratoStoreLookup
     Friend WithEvents GroupChoice As SilaStoreChoice
     Friend WithEvents PriceChoice As SilaStorePriceChoice
     Friend WithEvents RecordsGroup As DevExpress.XtraEditors.GroupControl
@@ -215,7 +215,7 @@ Partial Class FrmStorePolicies
     Friend WithEvents CustomerGroup As DevExpress.XtraEditors.GroupControl
     Friend WithEvents CustomerFields As TableLayoutPanel
     Friend WithEvents ExternalEdit As DevExpress.XtraEditors.TextEdit
-    Friend WithEvents CustomerAccount As SilaStoreLookup
+    Friend WithEvents CustomerAccount As VelratoStoreLookup
     Friend WithEvents StatusLabel As DevExpress.XtraEditors.LabelControl
     Friend WithEvents Commands As TableLayoutPanel
     Friend WithEvents SaveButton As DevExpress.XtraEditors.SimpleButton

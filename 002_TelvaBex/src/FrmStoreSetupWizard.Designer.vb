@@ -38,12 +38,12 @@ Partial Class FrmStoreSetupWizard
         BooksGrid = New TableLayoutPanel()
         ConnectionGrid = New TableLayoutPanel()
         ItemsGrid = New TableLayoutPanel()
-        StoreChoice = New VelratoStoreChoice()
-        SalesChoice = New VelratoStoreChoice()
-        PreliminaryChoice = New VelratoStoreChoice()
+        StoreChoice = New SilaStoreChoice()
+        SalesChoice = New SilaStoreChoice()
+        PreliminaryChoice = New SilaStoreChoice()
         GuestLookup = New VelratoStoreLookup()
-        GuestPriceChoice = New VelratoStorePriceChoice(False)
-        MemberPriceChoice = New VelratoStorePriceChoice(False)
+        GuestPriceChoice = New SilaStorePriceChoice(False)
+        MemberPriceChoice = New SilaStorePriceChoice(False)
         BooksNote = New DevExpress.XtraEditors.LabelControl()
         PasteBox = New DevExpress.XtraEditors.MemoEdit()
         EndpointEdit = New DevExpress.XtraEditors.TextEdit()
@@ -316,12 +316,12 @@ Partial Class FrmStoreSetupWizard
     Friend WithEvents BooksGrid As TableLayoutPanel
     Friend WithEvents ConnectionGrid As TableLayoutPanel
     Friend WithEvents ItemsGrid As TableLayoutPanel
-    Friend WithEvents StoreChoice As VelratoStoreChoice
-    Friend WithEvents SalesChoice As VelratoStoreChoice
-    Friend WithEvents PreliminaryChoice As VelratoStoreChoice
+    Friend WithEvents StoreChoice As SilaStoreChoice
+    Friend WithEvents SalesChoice As SilaStoreChoice
+    Friend WithEvents PreliminaryChoice As SilaStoreChoice
     Friend WithEvents GuestLookup As VelratoStoreLookup
-    Friend WithEvents GuestPriceChoice As VelratoStorePriceChoice
-    Friend WithEvents MemberPriceChoice As VelratoStorePriceChoice
+    Friend WithEvents GuestPriceChoice As SilaStorePriceChoice
+    Friend WithEvents MemberPriceChoice As SilaStorePriceChoice
     Friend WithEvents BooksNote As DevExpress.XtraEditors.LabelControl
     Friend WithEvents PasteBox As DevExpress.XtraEditors.MemoEdit
     Friend WithEvents EndpointEdit As DevExpress.XtraEditors.TextEdit

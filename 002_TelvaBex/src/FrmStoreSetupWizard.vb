@@ -14,7 +14,7 @@ Imports DevExpress.XtraEditors
 Public Partial Class FrmStoreSetupWizard
 
     Private repo As VelratoStoreRepository
-    Private proposal As VelratoStoreSetupService.Proposal
+    Private proposal As SilaStoreSetupService.Proposal
     Private testedOk As Boolean
     Private parsing As Boolean
     Private nextTestAllowed As DateTime = DateTime.MinValue
@@ -87,7 +87,7 @@ Public Partial Class FrmStoreSetupWizard
             Throw New UnauthorizedAccessException("لا تملك صلاحية إعدادات المتجر.")
         End If
 
-        proposal = VelratoStoreSetupService.Propose(repo)
+        proposal = SilaStoreSetupService.Propose(repo)
         Dim settings = repo.Settings()
         ' The shipping item is read here only so SaveBooks can write it back unchanged. A missing
         ' column gives 0.
@@ -126,7 +126,7 @@ Public Partial Class FrmStoreSetupWizard
         SyncItemsStep()
     End Sub
 
-    Private Sub Fill(ByVal choice As VelratoStoreChoice, ByVal rows As DataTable, ByVal icon As Integer, ByVal selected As Long)
+    Private Sub Fill(ByVal choice As SilaStoreChoice, ByVal rows As DataTable, ByVal icon As Integer, ByVal selected As Long)
         choice.Properties.Items.Clear()
         For Each row As DataRow In rows.Rows
             choice.Properties.Items.Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem(
@@ -279,8 +279,8 @@ Public Partial Class FrmStoreSetupWizard
         End If
         ' The preliminary book is created before the guest account and needs both the sales book
         ' and the store.
-        If preliminaryID <= 0 Then preliminaryID = VelratoStoreSetupService.EnsurePreliminaryBook(repo, salesID, storeID)
-        If guestID <= 0 Then guestID = VelratoStoreSetupService.EnsureGuestAccount(repo)
+        If preliminaryID <= 0 Then preliminaryID = SilaStoreSetupService.EnsurePreliminaryBook(repo, salesID, storeID)
+        If guestID <= 0 Then guestID = SilaStoreSetupService.EnsureGuestAccount(repo)
         repo.SaveBooks(storeID, preliminaryID, salesID, guestID,
                        Math.Max(0, GuestPriceChoice.SelectedIndex), Math.Max(0, MemberPriceChoice.SelectedIndex),
                        shippingItem)
@@ -288,7 +288,7 @@ Public Partial Class FrmStoreSetupWizard
         ' step.
         FillPreliminary(preliminaryID)
         GuestLookup.Bind(repo, guestID)
-        proposal = VelratoStoreSetupService.Propose(repo)
+        proposal = SilaStoreSetupService.Propose(repo)
         Return True
     End Function
 

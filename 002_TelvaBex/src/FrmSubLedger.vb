@@ -308,7 +308,7 @@ Public Class FrmSubLedger
 
     Private Sub PrintActive(sender As Object, e As EventArgs) Handles BtnPrint.Click
         Dim grid = ActiveGrid()
-        Dim info As SilaReportFrameInfo
+        Dim info As VelratoReportFrameInfo
 
         ' The grid is empty before the first Show and after a scope that matched no control
         ' accounts.
@@ -316,7 +316,7 @@ Public Class FrmSubLedger
             StatusLabel.Text = "اعرض التقرير أولًا."
             Return
         End If
-        info = New SilaReportFrameInfo With {
+        info = New VelratoReportFrameInfo With {
             .Title = "دفتر الأستاذ المساعد - " & SilaGridPrint.TitleFromCaption(Tabs.SelectedTabPage.Text),
             .PrintedBy = Convert.ToString(TelvaBexModule.UserCaption),
             .PrintedAt = Now

@@ -12,7 +12,7 @@ Imports DevExpress.XtraGrid.Views.Grid
 Public Class FrmSubLedgerParties
 
     Public Property SelectedControlTreeID As Long
-    Private _controls As New List(Of VelratoSubLedgerControl)
+    Private _controls As New List(Of SilaSubLedgerControl)
     ''' <summary>
     ''' Replaced by the company setting in FormShown before the first reload.
     ''' </summary>
@@ -89,7 +89,7 @@ Public Class FrmSubLedgerParties
         End Try
     End Sub
 
-    Private Function SelectedControl() As VelratoSubLedgerControl
+    Private Function SelectedControl() As SilaSubLedgerControl
         ' Nothing or DBNull means no control account is picked, so the scope falls back to the
         ' type filter.
         If ControlEditor.EditValue Is Nothing OrElse IsDBNull(ControlEditor.EditValue) Then Return Nothing
@@ -97,7 +97,7 @@ Public Class FrmSubLedgerParties
         Return _controls.FirstOrDefault(Function(c) c.TreeID = id)
     End Function
 
-    Private Function TypeControls() As List(Of VelratoSubLedgerControl)
+    Private Function TypeControls() As List(Of SilaSubLedgerControl)
         ' Index 0 is the "all" item; -1 (no selection) is treated the same.
         If TypeEditor.SelectedIndex <= 0 Then Return _controls
         Dim selectedType = VelratoSubLedgerControlService.PartyTypeFromCaption(Convert.ToString(TypeEditor.EditValue, CultureInfo.InvariantCulture))
@@ -112,10 +112,10 @@ Public Class FrmSubLedgerParties
         ControlEditor.EditValue = If(scoped.Count = 1, CType(scoped(0).TreeID, Object), Nothing)
     End Sub
 
-    Private Function ScopeControls() As List(Of VelratoSubLedgerControl)
+    Private Function ScopeControls() As List(Of SilaSubLedgerControl)
         Dim selected = SelectedControl()
         ' A picked control account overrides the type filter.
-        Return If(selected IsNot Nothing, New List(Of VelratoSubLedgerControl) From {selected}, TypeControls())
+        Return If(selected IsNot Nothing, New List(Of SilaSubLedgerControl) From {selected}, TypeControls())
     End Function
 
     Private Sub ReloadParties(Optional keepTreeID As Long = 0)

@@ -47,7 +47,7 @@ Partial Class FrmSubLedgerSetup
         Me.BtnRemove = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnCheck = New DevExpress.XtraEditors.SimpleButton()
         Me.StatusLabel = New DevExpress.XtraEditors.LabelControl()
-        Me.SaveStatus = New TelvaBex.VelratoSaveStatusBar()
+        Me.SaveStatus = New TelvaBex.SilaSaveStatusBar()
         Dim SettingsTable As System.Windows.Forms.TableLayoutPanel = New System.Windows.Forms.TableLayoutPanel()
         Dim lblCompany As DevExpress.XtraEditors.LabelControl = New DevExpress.XtraEditors.LabelControl()
         Dim lblMode As DevExpress.XtraEditors.LabelControl = New DevExpress.XtraEditors.LabelControl()
@@ -410,5 +410,5 @@ Partial Class FrmSubLedgerSetup
     Friend WithEvents BtnRemove As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents BtnCheck As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents StatusLabel As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
 End Class

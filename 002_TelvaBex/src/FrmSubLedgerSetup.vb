@@ -372,11 +372,11 @@ Public Class FrmSubLedgerSetup
             operationToken = SaveStatus.BeginOperation()
             baseline = CaptureSetupStatusSignature()
 
-            Dim payload As New List(Of VelratoSubLedgerControl)
+            Dim payload As New List(Of SilaSubLedgerControl)
             For Each row As DataRow In _controls.Rows
                 If row.RowState = DataRowState.Deleted Then Continue For
                 Dim partyType = VelratoSubLedgerControlService.PartyTypeFromCaption(Convert.ToString(row("PartyTypeCaption"), CultureInfo.InvariantCulture))
-                payload.Add(New VelratoSubLedgerControl() With {
+                payload.Add(New SilaSubLedgerControl() With {
                     .TreeID = Convert.ToInt64(row("TreeID"), CultureInfo.InvariantCulture),
                     .PartyType = partyType,
                     .Note = Convert.ToString(row("Note"), CultureInfo.InvariantCulture)})

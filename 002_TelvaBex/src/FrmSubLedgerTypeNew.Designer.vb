@@ -42,7 +42,7 @@ Partial Class FrmSubLedgerTypeNew
         Me.BtnSave = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnHide = New DevExpress.XtraEditors.SimpleButton()
         Me.StatusLabel = New DevExpress.XtraEditors.LabelControl()
-        Me.SaveStatus = New VelratoSaveStatusBar()
+        Me.SaveStatus = New SilaSaveStatusBar()
         CType(Me.EditorsGroup, ComponentModel.ISupportInitialize).BeginInit()
         Me.EditorsGroup.SuspendLayout()
         CType(Me.TypeEditor.Properties, ComponentModel.ISupportInitialize).BeginInit()
@@ -288,5 +288,5 @@ Partial Class FrmSubLedgerTypeNew
     Friend WithEvents BtnSave As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents BtnHide As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents StatusLabel As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
 End Class

@@ -4,14 +4,14 @@ Imports DevExpress.XtraEditors
 Public Class FrmSubLedgerTypeNew
 
     Private ReadOnly _classCodes As List(Of String)
-    Private ReadOnly _customTypes As New List(Of VelratoSubLedgerTypeInfo)
+    Private ReadOnly _customTypes As New List(Of SilaSubLedgerTypeInfo)
     Private _loadingTypes As Boolean = True
 
     ''' <summary>سلسلة الاتصال بقاعدة بيانات الشركة.</summary>
     Public Property ConnectionString As String = ""
 
     ''' <summary>النوع المحفوظ بعد نجاح الحفظ.</summary>
-    Public Property CreatedType As VelratoSubLedgerTypeInfo
+    Public Property CreatedType As SilaSubLedgerTypeInfo
 
     ''' <summary>صحيح إذا كان للنافذة أثر في إعداد الأنواع.</summary>
     Public Property TypesChanged As Boolean
@@ -44,7 +44,7 @@ Public Class FrmSubLedgerTypeNew
             _customTypes.AddRange(VelratoSubLedgerControlService.LoadCustomTypes(ConnectionString))
             TypeEditor.Properties.Items.Clear()
             TypeEditor.Properties.Items.Add("نوع جديد")
-            For Each customType As VelratoSubLedgerTypeInfo In _customTypes
+            For Each customType As SilaSubLedgerTypeInfo In _customTypes
                 TypeEditor.Properties.Items.Add(customType.Caption)
             Next
             TypeEditor.SelectedIndex = 0
@@ -61,7 +61,7 @@ Public Class FrmSubLedgerTypeNew
         NameEditor.Focus()
     End Sub
 
-    Private Function SelectedCustomType() As VelratoSubLedgerTypeInfo
+    Private Function SelectedCustomType() As SilaSubLedgerTypeInfo
         ' Item 0 of TypeEditor is "new type", so custom types start at item 1. For example, item 3
         ' maps to _customTypes(2). Item 0 or any out-of-range index returns Nothing.
         Dim typeIndex As Integer = TypeEditor.SelectedIndex - 1
@@ -75,7 +75,7 @@ Public Class FrmSubLedgerTypeNew
     End Sub
 
     Private Sub ApplySelectedType()
-        Dim customType As VelratoSubLedgerTypeInfo = SelectedCustomType()
+        Dim customType As SilaSubLedgerTypeInfo = SelectedCustomType()
         Using SaveStatus.BeginLoading()
             NameEditor.Text = If(customType Is Nothing, "", customType.Caption)
             NatureEditor.SelectedIndex = If(customType Is Nothing OrElse customType.IsDebit, 0, 1)
@@ -114,10 +114,10 @@ Public Class FrmSubLedgerTypeNew
             ' This maps the item back to a code. Item 0, or an index past the list, gives an empty
             ' code.
             Dim classCode As String = If(selectedClassIndex <= 0 OrElse selectedClassIndex > _classCodes.Count, "", _classCodes(selectedClassIndex - 1))
-            Dim selected As VelratoSubLedgerTypeInfo = SelectedCustomType()
+            Dim selected As SilaSubLedgerTypeInfo = SelectedCustomType()
             ' If the service call throws, ReportSaved is never reached for this operation.
             Dim operation As VelratoSaveStatusOperation = SaveStatus.BeginOperation()
-            Dim row As VelratoSubLedgerTypeInfo
+            Dim row As SilaSubLedgerTypeInfo
             If selected Is Nothing Then
                 ' Item 1 is credit, and any other index is saved as debit.
                 row = VelratoSubLedgerControlService.AddCustomType(ConnectionString, NameEditor.Text,
@@ -152,7 +152,7 @@ Public Class FrmSubLedgerTypeNew
                 Throw New UnauthorizedAccessException("ليس لديك صلاحية إعداد الأستاذ المساعد.")
             End If
 
-            Dim selected As VelratoSubLedgerTypeInfo = SelectedCustomType()
+            Dim selected As SilaSubLedgerTypeInfo = SelectedCustomType()
             ' With no existing type selected, the click does nothing and shows no prompt.
             If selected Is Nothing Then Return
             If DevExpress.XtraEditors.XtraMessageBox.Show(

@@ -50,7 +50,7 @@ Partial Public Class FrmSupplierPerformance
 
     Private Sub EnsureReportShell()
         If _shell Is Nothing Then
-            _shell = New VelratoReportShellBinder(Me, ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary,
+            _shell = New SilaReportShellBinder(Me, ReportFilterRoot, ReportDrawerRoot, ReportAdvancedSummary,
                                                ReportFilterDrawer, BtnReportFilters, BtnPinReportFilters,
                                                ReportDrawerLayout, ReportFilterLayout, BtnSearch, CommandPanel)
         End If

@@ -36,7 +36,7 @@ Partial Public Class FrmSupplierPerformance
     Friend WithEvents ReportLayoutSupplierName As DevExpress.XtraLayout.LayoutControlItem
     Friend WithEvents ReportLayoutBranchName As DevExpress.XtraLayout.LayoutControlItem
 
-    Private _shell As VelratoReportShellBinder
+    Private _shell As SilaReportShellBinder
     Private _loading As Boolean
     Private _version As Integer
 

@@ -48,8 +48,8 @@ Public Class FrmSupplierPriceList
     ''' tooltips show as the base unit or base currency. A non-date value gives Nothing for an open
     ''' start or end.
     ''' </summary>
-    Private Function CurrentEntry() As VelratoSupplierPriceEntry
-        Return New VelratoSupplierPriceEntry With {
+    Private Function CurrentEntry() As SilaSupplierPriceEntry
+        Return New SilaSupplierPriceEntry With {
                     .ID = VelratoDimensionTags.ToId(AgreementID.Text),
                     .SupplierTreeID = VelratoDimensionTags.ToId(SupplierID.Text),
                     .ItemID = VelratoDimensionTags.ToId(ItemID.Text),
@@ -215,7 +215,7 @@ Public Class FrmSupplierPriceList
         ' The handler is Async Sub, and F10 can fire it again during the await. _busy drops
         ' repeated presses until the save finishes.
         If _busy Then Return
-        Dim entry As VelratoSupplierPriceEntry = CurrentEntry()
+        Dim entry As SilaSupplierPriceEntry = CurrentEntry()
         Dim rejection As String = VelratoSupplierPriceListService.Validate(entry)
         If rejection <> String.Empty Then
             StatusLabel.Text = rejection

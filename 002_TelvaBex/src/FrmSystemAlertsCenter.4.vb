@@ -16,7 +16,7 @@ Partial Public Class FrmSystemAlertsCenter
         Dim reviewTask = row IsNot Nothing AndAlso SafeString(row, "ActionType", "") = "mfgreview"
         ' The "|" after the cache key keeps a key like "A1" from matching another session's
         ' "A12|..." prefix; only reminders owned by this session can be completed.
-        Dim personal = row IsNot Nothing AndAlso SafeString(row, "PersonalReminderID", "") <> "" AndAlso SafeString(row, "PersonalReminderID", "") <> "0" AndAlso SafeString(row, "PersonalContextKey", "").StartsWith(SilaSessionContext.Current.CacheKey & "|", System.StringComparison.Ordinal)
+        Dim personal = row IsNot Nothing AndAlso SafeString(row, "PersonalReminderID", "") <> "" AndAlso SafeString(row, "PersonalReminderID", "") <> "0" AndAlso SafeString(row, "PersonalContextKey", "").StartsWith(VelratoSessionContext.Current.CacheKey & "|", System.StringComparison.Ordinal)
         ' A backdated cost replay counts only when its own reminder ID is present and not "0".
         Dim backdatedCostReplay = row IsNot Nothing AndAlso SafeString(row, "CategoryKey", "") = "BackdatedCostReplay" AndAlso SafeString(row, "BackdatedReminderID", "") <> "" AndAlso SafeString(row, "BackdatedReminderID", "") <> "0"
         BtnCompleteReview.Text = If(reviewTask, "تمت مراجعة الطلب", "تم")
@@ -29,8 +29,8 @@ Partial Public Class FrmSystemAlertsCenter
     ''' Snapshot of the reminder as the grid loaded it. CLng throws on an empty string, so the ID
     ''' columns must already hold numbers before this is called.
     ''' </summary>
-    Private Function PersonalReminderWitness(row As DataRow) As SilaReminderItem
-        Return New SilaReminderItem With {
+    Private Function PersonalReminderWitness(row As DataRow) As VelratoReminderItem
+        Return New VelratoReminderItem With {
             .ReminderID = CLng(SafeString(row, "PersonalReminderID", "")),
             .ContextKey = SafeString(row, "PersonalContextKey", ""),
             .SourceKind = SafeString(row, "PersonalSourceKind", ""),
@@ -266,8 +266,8 @@ Partial Public Class FrmSystemAlertsCenter
         If changed Then ApplyFilters()
     End Sub
 
-    Private Function BuildPrintFrame(company As SilaReportFrameCompany) As SilaReportFrameInfo
-        Dim info As New SilaReportFrameInfo With {
+    Private Function BuildPrintFrame(company As VelratoReportFrameCompany) As VelratoReportFrameInfo
+        Dim info As New VelratoReportFrameInfo With {
             .Title = Me.Text,
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now,
@@ -282,7 +282,7 @@ Partial Public Class FrmSystemAlertsCenter
         Return info
     End Function
 
-    Friend Function BuildPrintLink(grid As DevExpress.XtraGrid.GridControl, Optional company As SilaReportFrameCompany = Nothing) As DevExpress.XtraPrinting.PrintableComponentLink
+    Friend Function BuildPrintLink(grid As DevExpress.XtraGrid.GridControl, Optional company As VelratoReportFrameCompany = Nothing) As DevExpress.XtraPrinting.PrintableComponentLink
         ' Each call gets its own PrintingSystem, so links from earlier prints are not reused.
         Dim ps As New DevExpress.XtraPrinting.PrintingSystem()
         Dim l As New DevExpress.XtraPrinting.PrintableComponentLink(ps)

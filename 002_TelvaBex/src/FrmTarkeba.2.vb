@@ -68,7 +68,7 @@ Partial Public Class FrmTarkeba
 
         Try
             Dim connectionString As String = OBJ.SQLconn.ConnectionString
-            Dim templateLines As List(Of SilaInvoiceExpenseLine) = SilaInvoiceExpenseService.LoadTemplate(connectionString, productId)
+            Dim templateLines As List(Of VelratoInvoiceExpenseLine) = SilaInvoiceExpenseService.LoadTemplate(connectionString, productId)
             Using editor As New FrmInvoiceExpenseEditor(connectionString, templateLines, True)
                 If editor.ShowDialog(Me) <> DialogResult.OK Then Return
                 ' Saves only if the same product and connection are still current after the dialog

@@ -21,7 +21,7 @@ Partial Public Class FrmTarkeba
 
     Private Sub btn_print_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnPrint.Click
 
-        Dim info As New SilaReportFrameInfo With {
+        Dim info As New VelratoReportFrameInfo With {
             .Title = SilaGridPrint.TitleFromCaption(Text),
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now}
@@ -208,7 +208,7 @@ Partial Public Class FrmTarkeba
             SilaGridPrint.PrepareRightToLeft(pcl)
             pcl.RightToLeftLayout = True
 
-            Dim rtl As New SilaReportFrameInfo With {
+            Dim rtl As New VelratoReportFrameInfo With {
                 .Title = "قالب تصنيع",
                 .PrintedBy = Convert.ToString(UserCaption),
                 .PrintedAt = Now}

@@ -18,7 +18,7 @@ Partial Public Class FrmTarkeba
     Friend WithEvents BtnDelete As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents BtnSave As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents colUnitID As DevExpress.XtraGrid.Columns.GridColumn
-    Friend WithEvents SaveStatus As VelratoSaveStatusBar
+    Friend WithEvents SaveStatus As SilaSaveStatusBar
 
     ''' <summary>
     ''' Public and settable from outside the form, for example before it is shown. It starts at 0 on

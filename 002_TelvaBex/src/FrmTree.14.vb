@@ -390,9 +390,9 @@ Partial Public Class FrmTree
         Friend ReadOnly Version As Long
         Friend ReadOnly SourceRows As DataTable
         Friend ReadOnly SnapshotRows As DataTable
-        Friend ReadOnly Proof As VelratoScopedAccountBalanceRequest
+        Friend ReadOnly Proof As SilaScopedAccountBalanceRequest
 
-        Friend Sub New(value As DevExpress.XtraPrinting.LinkBase, titleValue As String, included As Boolean, identityValue As String, versionValue As Long, sourceValue As DataTable, snapshotValue As DataTable, proofValue As VelratoScopedAccountBalanceRequest)
+        Friend Sub New(value As DevExpress.XtraPrinting.LinkBase, titleValue As String, included As Boolean, identityValue As String, versionValue As Long, sourceValue As DataTable, snapshotValue As DataTable, proofValue As SilaScopedAccountBalanceRequest)
             Link = value
             Title = titleValue
             BalanceIncluded = included

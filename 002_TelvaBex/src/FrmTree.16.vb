@@ -148,7 +148,7 @@ Partial Public Class FrmTree
 							Dim printBalanceTreeIds = (From r In chartPrintSource.Rows.Cast(Of DataRow)()
 													   Where Not r.IsNull("TreeID") AndAlso CLng(r("TreeID")) > 0
 													   Select CLng(r("TreeID"))).Distinct().ToArray()
-							Dim printBalances As VelratoAccountRegisterBalances = Nothing
+							Dim printBalances As SilaAccountRegisterBalances = Nothing
 							If showBalanceColumn Then
 								printBalances = Await ReadDisplayedRegisterBalancesAsync(balanceCatalog, chartPrintSource, CancellationToken.None)
 								' The await can outlast edits to the chart, so the build stops if

@@ -5,7 +5,7 @@ Partial Class FrmTree
     Protected Friend WithEvents TreeIdNumber As DevExpress.XtraEditors.TextEdit
     Protected Friend WithEvents LabelControl13 As DevExpress.XtraEditors.LabelControl
     Protected Friend WithEvents BtnArsheef As DevExpress.XtraEditors.SimpleButton
-    Protected Friend WithEvents BtnStorePrice As VelratoStoreCommand
+    Protected Friend WithEvents BtnStorePrice As SilaStoreCommand
     Protected Friend WithEvents XtraTabPage_Service As DevExpress.XtraTab.XtraTabPage
     Protected Friend WithEvents LabelControl31 As DevExpress.XtraEditors.LabelControl
     Protected Friend WithEvents CarEngine As DevExpress.XtraEditors.TextEdit

@@ -89,7 +89,7 @@ Partial Public Class FrmTree
         ' Any change in company source, user, permission, branch, currency, session, cost centre,
         ' currency mode or balance visibility gives a different string. A missing session gives an
         ' empty segment.
-        Return SilaReadOnlyDataLoader.CaptureCompanySource() & "|" & SilaWorkspaceAuthorizationService.CurrentUserNumber().ToString() & "|" & SilaWorkspaceAuthorizationService.CurrentPermissionIdentity() & "|" & Convert.ToString(CurrentBranchID) & "|" & Convert.ToString(SysCurrID) & "|" & If(SilaSessionContext.Current Is Nothing, "", SilaSessionContext.Current.CacheKey) & "|" & RegisterCostCenter.GetValueOrDefault().ToString() & "|" & CBool(IsSysMultiCurr).ToString() & "|" & ChartBalancesVisible().ToString()
+        Return SilaReadOnlyDataLoader.CaptureCompanySource() & "|" & SilaWorkspaceAuthorizationService.CurrentUserNumber().ToString() & "|" & SilaWorkspaceAuthorizationService.CurrentPermissionIdentity() & "|" & Convert.ToString(CurrentBranchID) & "|" & Convert.ToString(SysCurrID) & "|" & If(VelratoSessionContext.Current Is Nothing, "", VelratoSessionContext.Current.CacheKey) & "|" & RegisterCostCenter.GetValueOrDefault().ToString() & "|" & CBool(IsSysMultiCurr).ToString() & "|" & ChartBalancesVisible().ToString()
     End Function
 
     Private Function ChartBalancesVisible() As Boolean

@@ -47,7 +47,7 @@ Partial Public Class FrmTree
     ''' rights, or nodes without a TreeID. Callers then fall back to the default row height and cell
     ''' drawing.
     ''' </summary>
-    Private Function VisibleRegisterLines(node As TreeListNode) As IReadOnlyList(Of VelratoScopedAccountCurrencyLine)
+    Private Function VisibleRegisterLines(node As TreeListNode) As IReadOnlyList(Of SilaScopedAccountCurrencyLine)
         If Not RegisterHasMultipleCurrencies OrElse node Is Nothing OrElse Not colTreeMelsavel.Visible Then
             Return Nothing
         End If
@@ -58,13 +58,13 @@ Partial Public Class FrmTree
         End If
         Dim linesByAccount = TryCast(
             data.ExtendedProperties("RegisterCurrencyDisplayLines"),
-            Dictionary(Of Long, IReadOnlyList(Of VelratoScopedAccountCurrencyLine)))
+            Dictionary(Of Long, IReadOnlyList(Of SilaScopedAccountCurrencyLine)))
         If linesByAccount Is Nothing Then
             Return Nothing
         End If
 
         Dim accountId = node.GetValue("TreeID")
-        Dim lines As IReadOnlyList(Of VelratoScopedAccountCurrencyLine) = Nothing
+        Dim lines As IReadOnlyList(Of SilaScopedAccountCurrencyLine) = Nothing
         If accountId IsNot Nothing AndAlso Not IsDBNull(accountId) Then
             linesByAccount.TryGetValue(CLng(accountId), lines)
         End If
@@ -134,7 +134,7 @@ Partial Public Class FrmTree
                          Function(row) If(row.IsNull("TreeParentID"), 0L, CLng(row("TreeParentID"))))
     End Function
 
-    Private Function ReadDisplayedRegisterBalancesAsync(source As String, rows As DataTable, token As Threading.CancellationToken) As Task(Of VelratoAccountRegisterBalances)
+    Private Function ReadDisplayedRegisterBalancesAsync(source As String, rows As DataTable, token As Threading.CancellationToken) As Task(Of SilaAccountRegisterBalances)
         Dim accountRows = rows.Rows.Cast(Of DataRow)().
             Where(Function(row) Not row.IsNull("TreeID") AndAlso CLng(row("TreeID")) > 0)
         Dim currencyId As Long = CLng(OBJ.ToDec(SysCurrID, Nothing))

@@ -313,7 +313,7 @@ Partial Public Class FrmTree
     ''' </summary>
     Private Sub ConfigureSubLedgerChart()
         _subLedgerEnabled = False
-        _subLedgerControls = New List(Of VelratoSubLedgerControl)
+        _subLedgerControls = New List(Of SilaSubLedgerControl)
         If TempParentTreeID = 0 AndAlso VelratoSubLedgerDisplay.IsEnabledCached() Then
             Try
                 _subLedgerControls = VelratoSubLedgerControlService.LoadControls(OBJ.SQLconn.ConnectionString)

@@ -195,7 +195,7 @@ Partial Public Class FrmTree
                 ' so it checks the number that will be stored.
                 If Not ValidateTreeNumberBeforeSave() Then Exit Sub
                 Dim insertOperation As SilaSaveStatusOperation = RecordStatus.BeginOperation()
-                Dim insertResult As SilaIdentityInsertResult = OBJ.AddNewRowByTableNameWithIdentityCached("TblTree", "TreeID", OBJ.ToDec(User, Nothing), Me, 0, 0)
+                Dim insertResult As VelratoIdentityInsertResult = OBJ.AddNewRowByTableNameWithIdentityCached("TblTree", "TreeID", OBJ.ToDec(User, Nothing), Me, 0, 0)
                 ERR = insertResult.ErrorMessage
                 If ERR <> "" Then
                     saveHadError = True

@@ -226,7 +226,7 @@ Partial Public Class FrmTree
 
         If OBJ.CheckRecordExsist(duplicateSql) Then
             ' An empty result means no free number was found, and the shorter message is shown.
-            Dim nextNumber As String = VelratoTreeNumbering.NextFreeNumberFrom(OBJ.SQLconn.ConnectionString, TreeNum.Text.Trim)
+            Dim nextNumber As String = SilaTreeNumbering.NextFreeNumberFrom(OBJ.SQLconn.ConnectionString, TreeNum.Text.Trim)
             Dim messageText As String = "الرقم " & TreeNum.Text.Trim & " مستخدم لحساب آخر."
             If nextNumber <> "" Then messageText = "الرقم " & TreeNum.Text.Trim & " مستخدم لحساب آخر. الرقم المتاح التالي: " & nextNumber & "."
             DevExpress.XtraEditors.XtraMessageBox.Show(messageText, "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)

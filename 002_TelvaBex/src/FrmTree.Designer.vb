@@ -8,11 +8,11 @@ Partial Class FrmTree
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FrmTree))
-        Me.RecordStatus = New TelvaBex.VelratoSaveStatusBar()
+        Me.RecordStatus = New TelvaBex.SilaSaveStatusBar()
         Me.PanelControl1 = New DevExpress.XtraEditors.PanelControl()
         Me.ClassificationEditor = New TelvaBex.VelratoDocumentClassificationEditor()
         Me.BtnArsheef = New DevExpress.XtraEditors.SimpleButton()
-        Me.BtnStorePrice = New TelvaBex.VelratoStoreCommand(VelratoStoreAction.AccountPrice, True) With {.Visible = False}
+        Me.BtnStorePrice = New TelvaBex.SilaStoreCommand(VelratoStoreAction.AccountPrice, True) With {.Visible = False}
         Me.BtnExcel = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnMoveTreeHaraka = New DevExpress.XtraEditors.SimpleButton()
         Me.GroupInVisibleField = New DevExpress.XtraEditors.GroupControl()

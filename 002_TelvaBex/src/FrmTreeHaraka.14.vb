@@ -162,7 +162,7 @@ Partial Public Class FrmTreeHaraka
                 ' per line, so the joins never duplicate statement lines, and lines without a
                 ' match keep NULLs.
                 QaidLeftJoin = " OUTER APPLY (SELECT TOP(1) k.VisitFatra, k.PayMethod, k.ChPrivate, k.ChCompany, k.ComNo" &
-                               If(Not SilaHospitalSettlement.SplitColumnsExist(OBJ.SQLconn), "", ", k.HospitalCashAmount, k.HospitalCardAmount") &
+                               If(Not VelratoHospitalSettlement.SplitColumnsExist(OBJ.SQLconn), "", ", k.HospitalCashAmount, k.HospitalCardAmount") &
                                " FROM TblKhedma k JOIN TblSheet s1 ON s1.SheetID=b.DocumentType " &
                                "WHERE s1.DocumentType=22 AND k.FatoraID=b.DocumentID AND k.Del<>1) Khedma" &
                                " OUTER APPLY (SELECT TOP(1) m.ComNo FROM TblAlamalyat m JOIN TblSheet s2 ON s2.SheetID=b.DocumentType " &
@@ -170,7 +170,7 @@ Partial Public Class FrmTreeHaraka
 
                 ' أسلوب اندماج بدون تكرار للأعمدة ( بدون *  )
                 Dim PayChannelProjection As String =
-                    If(SilaHospitalSettlement.SplitColumnsExist(OBJ.SQLconn),
+                    If(VelratoHospitalSettlement.SplitColumnsExist(OBJ.SQLconn),
                        "CASE WHEN (ISNULL(Khedma.HospitalCashAmount,0)>0 AND ISNULL(Khedma.HospitalCardAmount,0)>0) THEN N'مختلط' " &
                        "WHEN ISNULL(Khedma.HospitalCardAmount,0)>0 THEN N'بطاقة' " &
                        "WHEN ISNULL(Khedma.HospitalCashAmount,0)>0 THEN N'نقدي' " &

@@ -58,7 +58,7 @@ Partial Public Class FrmTreeHaraka
         ReportLayoutBranchName.Visibility = If(branchFilterVisible, DevExpress.XtraLayout.Utils.LayoutVisibility.Always, DevExpress.XtraLayout.Utils.LayoutVisibility.Never)
     End Sub
 
-    Private Function StatementCurrentBalanceText(ByVal formats As SilaNumberFormat.Snapshot, ByVal currencyName As String) As String
+    Private Function StatementCurrentBalanceText(ByVal formats As VelratoNumberFormat.Snapshot, ByVal currencyName As String) As String
         ' The balance line is omitted entirely when the full balance was not computed.
         If _statementFullBalanceAvailable = False Then Return ""
         Return vbCrLf & "الرصيد الحالي" & If(_statementCompleteBranchText <> "", " — " & _statementCompleteBranchText, "") & " : [ " & StatementPrintAmountText(formats, _statementFullBalance, OBJ.ToDec(_statementFullBalance, "n3")) & " ] " & currencyName
@@ -302,14 +302,14 @@ Partial Public Class FrmTreeHaraka
         Return _numberFinal
     End Function
 
-    Private Function StatementFinalPrintBalance(ByVal fallback As Decimal, ByVal formats As SilaNumberFormat.Snapshot, ByRef rawFinal As Decimal) As Decimal
+    Private Function StatementFinalPrintBalance(ByVal fallback As Decimal, ByVal formats As VelratoNumberFormat.Snapshot, ByRef rawFinal As Decimal) As Decimal
         rawFinal = StatementFinalBalance(fallback)
         ' The printed value is rounded with "n3", for example 12.34567 to 12.346, while rawFinal
         ' keeps the unrounded figure.
         Return OBJ.ToDec(rawFinal, "n3")
     End Function
 
-    Private Shared Function StatementPrintAmountText(ByVal formats As SilaNumberFormat.Snapshot, ByVal raw As Object, ByVal legacy As String) As String
+    Private Shared Function StatementPrintAmountText(ByVal formats As VelratoNumberFormat.Snapshot, ByVal raw As Object, ByVal legacy As String) As String
         Dim formatted As String = Nothing
         ' The legacy text is used whenever the snapshot cannot format the value as an amount.
         Return If(formats.TryFormatValue(SilaNumberKind.Amount, raw, formatted), formatted, legacy)

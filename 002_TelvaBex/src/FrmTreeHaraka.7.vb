@@ -97,9 +97,9 @@ Partial Public Class FrmTreeHaraka
         TreeName.Select()
     End Sub
 
-    Private Function BuildPrintFrame(company As SilaReportFrameCompany) As SilaReportFrameInfo
+    Private Function BuildPrintFrame(company As VelratoReportFrameCompany) As VelratoReportFrameInfo
         EnsureReportShell()
-        Dim frame = New SilaReportFrameInfo() With {
+        Dim frame = New VelratoReportFrameInfo() With {
                 .Title = "تقرير حركة حساب - " & StatementSubject(),
                 .BranchId = BranchID.Text,
                 .PrintedBy = Convert.ToString(UserCaption),
@@ -114,7 +114,7 @@ Partial Public Class FrmTreeHaraka
         If StatementBranchDescription() <> "" AndAlso Not frame.FilterLines.Any(Function(line) line.Contains(BranchName.Text.Trim)) Then
             frame.FilterLines.Add("الفرع: " & BranchName.Text.Trim)
         End If
-        Dim formats = SilaNumberFormat.Capture(_numberSearchSource)
+        Dim formats = VelratoNumberFormat.Capture(_numberSearchSource)
         Dim currencySuffix As Object = SysCurrName
         ' The suffix is the system currency unless a currency is selected. In that case it is the
         ' text before the first hyphen, for example "A - B" gives "A".
@@ -158,7 +158,7 @@ Partial Public Class FrmTreeHaraka
     Private Shared Function DrawFatoraPrintCell(graph As BrickGraphics, text As String, rect As RectangleF, font As Font, backColor As Color, align As StringAlignment) As TextBrick
         Return graph.DrawBrick(Of TextBrick)(CreateFatoraPrintCell(text, rect, font, backColor, align), rect)
     End Function
-    Private Shared Function FatoraPrintNumber(formats As SilaNumberFormat.Snapshot, kind As SilaNumberKind, value As Object) As String
+    Private Shared Function FatoraPrintNumber(formats As VelratoNumberFormat.Snapshot, kind As SilaNumberKind, value As Object) As String
         Dim text As String = Nothing
         ' Without a snapshot, or when it cannot format the kind, the value falls back to three
         ' decimals in the current culture. Nothing gives 0.000.
@@ -176,7 +176,7 @@ Partial Public Class FrmTreeHaraka
             Case Else : Return 1.0F
         End Select
     End Function
-    Private Shared Function FatoraDetailCellText(formats As SilaNumberFormat.Snapshot, column As GridColumn, detailRow As DataRow) As String
+    Private Shared Function FatoraDetailCellText(formats As VelratoNumberFormat.Snapshot, column As GridColumn, detailRow As DataRow) As String
         Select Case column.FieldName
             Case "FatoraKmia", "Altol", "Alard", "Aladad" : Return FatoraPrintNumber(formats, SilaNumberKind.Quantity, detailRow(column.FieldName))
             Case "Sar" : Return FatoraPrintNumber(formats, SilaNumberKind.Price, detailRow(column.FieldName))

@@ -102,7 +102,7 @@ Partial Public Class FrmTreeHaraka
                     Case 25
                         ' Financial vouchers take their right from the current session rather than
                         ' from a user-row column.
-                        ik = If(VelratoFinancialTxnRights.FromCurrentSession().Access, 1, 0)
+                        ik = If(SilaFinancialTxnRights.FromCurrentSession().Access, 1, 0)
                 End Select
                 ' Holding the form-type right is not enough on its own. The sheet must also be
                 ' undeleted, belong to this form type and be assigned to the user's group.

@@ -155,7 +155,7 @@ Partial Public Class FrmTreeHaraka
     ''' Also a compile-time constant, so a new value takes effect only after a rebuild.
     ''' </summary>
     Private Const StatementLayoutVersion As String = "S-C1487"
-    Private _columnPlan As SilaReportColumnPlan
+    Private _columnPlan As VelratoReportColumnPlan
     Private _columnState As String
 
 End Class

@@ -36,9 +36,9 @@ Partial Public Class FrmTreeMelsavel
     ''' The plan is attached on first use. Its callbacks are delegates, so they read _balanceAging
     ''' and the other fields when invoked, not when attached.
     ''' </summary>
-    Private Function ColumnPlan() As SilaReportColumnPlan
+    Private Function ColumnPlan() As VelratoReportColumnPlan
         If _columnPlan Is Nothing Then
-            _columnPlan = SilaReportColumnPlan.Attach(Me, GridView1, BalanceLayoutVersion,
+            _columnPlan = VelratoReportColumnPlan.Attach(Me, GridView1, BalanceLayoutVersion,
                 AddressOf BalanceColumnOrder, AddressOf BalanceDefaultsForOldLayout,
                 AddressOf EnforceBalanceColumnRules, AddressOf BalancePrintWeight)
         End If

@@ -191,7 +191,7 @@ Partial Public Class FrmTreeMelsavel
             Return
         End If
 
-        Dim Composition As VelratoWhatsAppRuntimeCreateResult = VelratoWhatsAppRuntimeComposition.TryCreate(Nothing, Nothing)
+        Dim Composition As SilaWhatsAppRuntimeCreateResult = VelratoWhatsAppRuntimeComposition.TryCreate(Nothing, Nothing)
         If Not Composition.Succeeded Then
             XtraMessageBox.Show(Composition.UserMessageArabic, "مطالبات واتساب", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             ' Nothing has been queued at this point, so no duplicate warning is needed.
@@ -210,7 +210,7 @@ Partial Public Class FrmTreeMelsavel
         ' the early Returns, passes through the Finally that resets both.
         _whatsAppDebtCommandBusy = True
         BtnSendWhatsApp.Enabled = False
-        Using Runtime As VelratoWhatsAppCenterRuntime = Composition.Runtime
+        Using Runtime As SilaWhatsAppCenterRuntime = Composition.Runtime
             Try
                 Dim ReviewBox As New FrmMultiLineInputBox
                 ReviewBox.Text = "مراجعة مطالبة واتساب"
@@ -233,7 +233,7 @@ Partial Public Class FrmTreeMelsavel
                 ' step returns or fails.
                 Runtime.SaveWhatsAppLastMelsavelMessage(OwnerIdentity, WhatsAppTemplate)
 
-                Dim ClaimInputs As New List(Of VelratoWhatsAppDebtClaimInput)
+                Dim ClaimInputs As New List(Of SilaWhatsAppDebtClaimInput)
                 Dim ResolvedNumbersByAccount As New Dictionary(Of Long, String)
                 Dim RowPosition As Integer = 0
                 For GridRowHandle As Integer = 0 To GridView1.RowCount - 1
@@ -257,7 +257,7 @@ Partial Public Class FrmTreeMelsavel
                     If AccountId > 0 AndAlso
                        VelratoWhatsAppRecipientPhoneWorkflow.NeedsPhone(String.Empty, Phone) AndAlso
                        Not ResolvedNumbersByAccount.TryGetValue(AccountId, Phone) Then
-                        Dim AccountPhone As VelratoWhatsAppAccountPhone = Runtime.ReadAccountPhone(AccountId)
+                        Dim AccountPhone As SilaWhatsAppAccountPhone = Runtime.ReadAccountPhone(AccountId)
                         ' If the phone cannot be resolved, for example because the editor was
                         ' dismissed, the whole command stops before anything is queued.
                         If Not VelratoWhatsAppRecipientPhoneWorkflow.TryResolve(AccountPhone.CountryCode, AccountPhone.MobileNo, DebtRow.SMS_TreeName, Function(AccountName) FrmWhatsAppRecipientEditor.RequestAccountPhone(Me, AccountName), Phone) Then Return
@@ -265,7 +265,7 @@ Partial Public Class FrmTreeMelsavel
                     End If
                     ' Including the row handle keeps ids distinct when one account appears on
                     ' several rows. For example, account 1205 on row handle 3 gives "Debt:1205:3".
-                    ClaimInputs.Add(New VelratoWhatsAppDebtClaimInput With {
+                    ClaimInputs.Add(New SilaWhatsAppDebtClaimInput With {
                         .DurableId = "Debt:" & AccountId.ToString() & ":" & GridRowHandle.ToString(),
                         .AccountId = AccountId,
                         .Name = DebtRow.SMS_TreeName,
@@ -288,7 +288,7 @@ Partial Public Class FrmTreeMelsavel
                 ' without stopping the rest.
                 For Each Claim In Preparation.Eligible
                     Try
-                        Dim Job As VelratoWhatsAppOutboxJob = Runtime.Enqueue(
+                        Dim Job As SilaWhatsAppOutboxJob = Runtime.Enqueue(
                             Claim.RequestId,
                             Claim.RecipientE164,
                             Claim.Message,
@@ -308,7 +308,7 @@ Partial Public Class FrmTreeMelsavel
                     End Try
                 Next
 
-                Dim AppHostStartResult As VelratoWhatsAppApplicationWorkerStartResult = Nothing
+                Dim AppHostStartResult As SilaWhatsAppApplicationWorkerStartResult = Nothing
                 ' The worker is started only when at least one message was queued.
                 If QueuedCount > 0 Then
                     RuntimeStartRequested = True
@@ -354,7 +354,7 @@ Partial Public Class FrmTreeMelsavel
     End Sub
 
     Private Function BuildWhatsAppDebtExclusionSummary(
-        ByVal excluded As IEnumerable(Of VelratoWhatsAppDebtClaimOutcome)) As String
+        ByVal excluded As IEnumerable(Of SilaWhatsAppDebtClaimOutcome)) As String
         Dim ValidationFailures As Integer = 0
         Dim DuplicateFailures As Integer = 0
         If excluded IsNot Nothing Then

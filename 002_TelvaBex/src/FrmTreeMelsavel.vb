@@ -69,7 +69,7 @@ Partial Public Class FrmTreeMelsavel
     Dim _balanceBranchHook As Boolean
     Dim _whatsAppDebtCommandBusy As Boolean
     Dim _shell As SilaReportShellBinder
-    Dim _columnPlan As SilaReportColumnPlan
+    Dim _columnPlan As VelratoReportColumnPlan
     Dim _agingOrdered As Boolean
     Dim _otherBalancesShown As Boolean
 

@@ -13,7 +13,7 @@ Friend NotInheritable Class FrmTreeRenumberPreview
     Private ReadOnly _actor As Long
     Private ReadOnly _permission As String
 
-    Private _plan As VelratoTreeRenumberPreview
+    Private _plan As SilaTreeRenumberPreview
     Private _updatedCount As Integer
 
     Public Sub New()

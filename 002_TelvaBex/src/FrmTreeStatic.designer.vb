@@ -73,7 +73,7 @@ Partial Class FrmTreeStatic
         Me.TreeID_MandobMasrof = New DevExpress.XtraEditors.TextEdit()
         Me.TreeName_MandobMasrof = New DevExpress.XtraEditors.ComboBoxEdit()
         Me.XtraTabControl1 = New DevExpress.XtraTab.XtraTabControl()
-        Me.SaveStatus = New TelvaBex.VelratoSaveStatusBar()
+        Me.SaveStatus = New TelvaBex.SilaSaveStatusBar()
         Me.XtraTabPage1 = New DevExpress.XtraTab.XtraTabPage()
         Me.GroupControl38 = New DevExpress.XtraEditors.GroupControl()
         Me.TreeID_OtherDaen = New DevExpress.XtraEditors.TextEdit()

@@ -172,7 +172,7 @@ Public Class FrmUserGuide
         ' Offer to run the on-screen tour of this topic: of the screen the user came
         ' from when it documents it, otherwise of the topic's own screen.
         Dim currentContext = VelratoGuideRuntime.IdentityFor(SourceContext)
-        Dim tour As VelratoGuideTourDef = Nothing
+        Dim tour As SilaGuideTourDef = Nothing
         tour = VelratoGuideTourCatalog.FindForContext(topic.Id, SourceContext)
         ' The topic's own tour is the fallback only when the user did not come from one of the
         ' topic's screens.

@@ -8,7 +8,7 @@ Public Class FrmUserHistory
     Private Const LargeHistoryGridRowAutoHeightLimit As Integer = 200
     Private _shell As SilaReportShellBinder
     Private Const ColumnLayoutVersion As String = "S-C1488"
-    Private _columnPlan As SilaReportColumnPlan
+    Private _columnPlan As VelratoReportColumnPlan
 
     Private Sub EnsureReportShell()
         If _shell Is Nothing Then
@@ -86,9 +86,9 @@ Public Class FrmUserHistory
     ''' <summary>
     ''' The column plan is attached once and reused for layout and printing.
     ''' </summary>
-    Private Function ColumnPlan() As SilaReportColumnPlan
+    Private Function ColumnPlan() As VelratoReportColumnPlan
         If _columnPlan Is Nothing Then
-            _columnPlan = SilaReportColumnPlan.Attach(Me, GridView1, ColumnLayoutVersion,
+            _columnPlan = VelratoReportColumnPlan.Attach(Me, GridView1, ColumnLayoutVersion,
                 AddressOf HistoryColumnOrder, AddressOf HistoryDefaultsForOldLayout,
                 Nothing, AddressOf HistoryPrintWeight)
         End If
@@ -144,9 +144,9 @@ Public Class FrmUserHistory
 
     End Sub
 
-    Private Function BuildPrintFrame(company As SilaReportFrameCompany) As SilaReportFrameInfo
+    Private Function BuildPrintFrame(company As VelratoReportFrameCompany) As VelratoReportFrameInfo
         EnsureReportShell()
-        Dim info As New SilaReportFrameInfo With {
+        Dim info As New VelratoReportFrameInfo With {
             .Title = "تقرير حركة المستخدمين",
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now,
@@ -157,7 +157,7 @@ Public Class FrmUserHistory
         Return info
     End Function
 
-    Friend Function BuildPrintLink(Optional company As SilaReportFrameCompany = Nothing) As DevExpress.XtraPrinting.PrintableComponentLink
+    Friend Function BuildPrintLink(Optional company As VelratoReportFrameCompany = Nothing) As DevExpress.XtraPrinting.PrintableComponentLink
         Dim PS As DevExpress.XtraPrinting.PrintingSystem = New DevExpress.XtraPrinting.PrintingSystem()
         Dim link As New DevExpress.XtraPrinting.PrintableComponentLink(PS)
         PS.Links.Add(link)

@@ -5,7 +5,7 @@ Imports DevExpress.XtraEditors
 Partial Public Class FrmVelratoErrorDetails
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Private ReadOnly _record As VelratoFailureRecord
+    Private ReadOnly _record As SilaFailureRecord
     Private ReadOnly _message As String
     Private ReadOnly _severity As MessageBoxIcon
     Private ReadOnly _bundleIssueID As Guid
@@ -15,11 +15,11 @@ Partial Public Class FrmVelratoErrorDetails
     Private _nativeOk As DevExpress.XtraEditors.SimpleButton
     Private _sendAfterClose As Boolean
 
-    Public Sub New(message As String, record As VelratoFailureRecord)
+    Public Sub New(message As String, record As SilaFailureRecord)
         Me.New(message, record, MessageBoxIcon.Error)
     End Sub
 
-    Public Sub New(message As String, record As VelratoFailureRecord, severity As MessageBoxIcon)
+    Public Sub New(message As String, record As SilaFailureRecord, severity As MessageBoxIcon)
         InitializeComponent()
 
         If record Is Nothing Then
@@ -286,7 +286,7 @@ Partial Public Class FrmVelratoErrorDetails
         End Try
     End Function
 
-    Private Shared Sub ShowCapturedFailure(message As String, record As VelratoFailureRecord, owner As IWin32Window, severity As MessageBoxIcon)
+    Private Shared Sub ShowCapturedFailure(message As String, record As SilaFailureRecord, owner As IWin32Window, severity As MessageBoxIcon)
         Dim ownerControl = TryCast(owner, Control)
         ' The owner may have been disposed between queueing and running.
         If ownerControl IsNot Nothing AndAlso ownerControl.IsDisposed Then
@@ -361,7 +361,7 @@ Partial Public Class FrmVelratoErrorDetails
             ' workspace mode and Settings in any other mode.
             Dim entryPoint = ZaldaTorEntryPoint.Login
             If Not String.IsNullOrWhiteSpace(Convert.ToString(UserCaption)) Then
-                entryPoint = If(VelratoMainShellModeResolver.Resolve() = VelratoMainShellMode.Workspace,
+                entryPoint = If(VelratoMainShellModeResolver.Resolve() = SilaMainShellMode.Workspace,
                                 ZaldaTorEntryPoint.MainShell,
                                 ZaldaTorEntryPoint.Settings)
             End If
@@ -407,7 +407,7 @@ Partial Public Class FrmVelratoErrorDetails
             End Try
             Dim entryPoint = ZaldaTorEntryPoint.Login
             If Not String.IsNullOrWhiteSpace(Convert.ToString(UserCaption)) Then
-                entryPoint = If(VelratoMainShellModeResolver.Resolve() = VelratoMainShellMode.Workspace,
+                entryPoint = If(VelratoMainShellModeResolver.Resolve() = SilaMainShellMode.Workspace,
                                 ZaldaTorEntryPoint.MainShell,
                                 ZaldaTorEntryPoint.Settings)
             End If

@@ -8,8 +8,8 @@ Partial Public Class FrmVelratoReligiousLibrary
     Private Const MissingCityCatalogMessage As String = "تعذر تحميل قائمة المدن."
     Private ReadOnly _runtime As VelratoReligiousRuntimeService
     Private ReadOnly _canManageCompanySettings As Boolean
-    Private ReadOnly _companyCityItems As New List(Of VelratoReligiousCitySelectionItem)
-    Private ReadOnly _deviceCityItems As New List(Of VelratoReligiousCitySelectionItem)
+    Private ReadOnly _companyCityItems As New List(Of SilaReligiousCitySelectionItem)
+    Private ReadOnly _deviceCityItems As New List(Of SilaReligiousCitySelectionItem)
     Private ReadOnly _contentItems As New List(Of VelratoReligiousContentListItem)
     Private _refreshingPackage As Boolean
     Private _savingSettings As Boolean
@@ -124,7 +124,7 @@ Partial Public Class FrmVelratoReligiousLibrary
         BindTimetable(_runtime.GetDaySnapshot(DateTimeOffset.Now.ToOffset(TimeSpan.FromHours(2))))
     End Sub
 
-    Private Sub BindTimetable(snapshot As VelratoReligiousDaySnapshot)
+    Private Sub BindTimetable(snapshot As SilaReligiousDaySnapshot)
         Dim table As New System.Data.DataTable()
         table.Columns.Add("PrayerCaption", GetType(String))
         table.Columns.Add("PrayerTime", GetType(String))
@@ -308,7 +308,7 @@ Partial Public Class FrmVelratoReligiousLibrary
             ' clears it.
             _savingSettings = True
             If _canManageCompanySettings Then
-                _runtime.SaveCompanySettings(New VelratoReligiousCompanySettings With {
+                _runtime.SaveCompanySettings(New SilaReligiousCompanySettings With {
                     .PanelEnabled = chkCompanyPanel.Checked,
                     .CityCode = _runtime.CompanySettings.CityCode,
                     .PrayerNotifications = chkCompanyPrayer.Checked,
@@ -352,7 +352,7 @@ Partial Public Class FrmVelratoReligiousLibrary
         Return True
     End Function
 
-    Private Shared Sub SelectCity(combo As ComboBoxEdit, items As IList(Of VelratoReligiousCitySelectionItem), cityCode As String, includeCompanyDefault As Boolean)
+    Private Shared Sub SelectCity(combo As ComboBoxEdit, items As IList(Of SilaReligiousCitySelectionItem), cityCode As String, includeCompanyDefault As Boolean)
         ' Resetting first means an unmatched code clears any earlier selection instead of leaving
         ' it in place. Every current caller passes False, so an unknown code leaves nothing
         ' selected.
@@ -465,9 +465,9 @@ Partial Public Class FrmVelratoReligiousLibrary
     End Sub
 
     Private NotInheritable Class VelratoReligiousContentListItem
-        Public ReadOnly Property Item As VelratoReligiousContentItem
+        Public ReadOnly Property Item As SilaReligiousContentItem
 
-        Public Sub New(value As VelratoReligiousContentItem)
+        Public Sub New(value As SilaReligiousContentItem)
             Item = value
         End Sub
 

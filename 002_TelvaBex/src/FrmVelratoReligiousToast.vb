@@ -33,7 +33,7 @@ Public Class FrmVelratoReligiousToast
         End Get
     End Property
 
-    Public Sub ShowEvent(owner As Form, scheduledEvent As VelratoReligiousScheduledEvent, Optional cityName As String = Nothing)
+    Public Sub ShowEvent(owner As Form, scheduledEvent As SilaReligiousScheduledEvent, Optional cityName As String = Nothing)
         If IsDisposed OrElse Disposing OrElse scheduledEvent Is Nothing OrElse String.IsNullOrWhiteSpace(scheduledEvent.TitleAr) Then
             Return
         End If

@@ -35,7 +35,7 @@ Partial Public Class FrmVelratoStudio
     Friend WithEvents ExcelButton As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents WhatsAppButton As DevExpress.XtraEditors.SimpleButton
 
-    Private Sub New(ByVal factory As Func(Of IVelratoStudioBrain), ByVal withoutHost As Boolean)
+    Private Sub New(ByVal factory As Func(Of ISilaStudioBrain), ByVal withoutHost As Boolean)
         ' Set for the whole of InitializeComponent; Finally clears it even if initialization
         ' throws.
         loading = True
@@ -101,7 +101,7 @@ Partial Public Class FrmVelratoStudio
         BindReadyReports()
     End Sub
 
-    Private Shared Function FieldsJson(ByVal values As IEnumerable(Of VelratoReportFieldMetadata)) As JArray
+    Private Shared Function FieldsJson(ByVal values As IEnumerable(Of SilaReportFieldMetadata)) As JArray
         Return New JArray(values.Select(Function([field]) New JObject({
             New JProperty("key", [field].Key),
             New JProperty("caption", [field].Caption),

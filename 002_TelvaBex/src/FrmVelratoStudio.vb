@@ -18,12 +18,12 @@ Partial Public Class FrmVelratoStudio
     Friend Const SpeakerVelrato As String = "سيلا AI"
 
     Private context As VelratoReportStudioContext
-    Private brain As IVelratoStudioBrain
+    Private brain As ISilaStudioBrain
     ''' <summary>
     ''' The factory is ReadOnly but brain is not, so the brain instance can be replaced after
     ''' construction while the way of creating one stays fixed.
     ''' </summary>
-    Private ReadOnly brainFactory As Func(Of IVelratoStudioBrain)
+    Private ReadOnly brainFactory As Func(Of ISilaStudioBrain)
     Private ReadOnly hostless As Boolean
     Private requestCancel As CancellationTokenSource
     Private loading As Boolean

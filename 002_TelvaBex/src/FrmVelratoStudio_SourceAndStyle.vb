@@ -69,7 +69,7 @@ Friend NotInheritable Class VelratoReportScopedReader
 
     Friend Shared Function Read(ctx As VelratoReportStudioContext, sql As String,
                                 parameters As List(Of SqlParameter),
-                                token As CancellationToken) As VelratoReportProviderResult
+                                token As CancellationToken) As SilaReportProviderResult
         Try
             token.ThrowIfCancellationRequested()
             If Not sql.StartsWith("SELECT ", StringComparison.OrdinalIgnoreCase) _
@@ -126,14 +126,14 @@ Friend NotInheritable Class VelratoReportScopedReader
             Dim complete = result.Rows.Count <= 100000
             ' Drops the extra sentinel row, so an incomplete result holds exactly 100,000 rows.
             If Not complete Then result.Rows.RemoveAt(result.Rows.Count - 1)
-            Return New VelratoReportProviderResult With {.State = VelratoReportProviderState.Ok,
+            Return New SilaReportProviderResult With {.State = VelratoReportProviderState.Ok,
                                                       .Table = result, .Complete = complete}
         Catch ex As UnauthorizedAccessException
-            Return VelratoReportProviderResult.Failed(VelratoReportProviderState.Denied,
+            Return SilaReportProviderResult.Failed(VelratoReportProviderState.Denied,
                 "النطاق لا يسمح بقراءة هذه البيانات.")
         Catch ex As Exception
             VelratoFailureDiagnostics.Capture(ex, "ReportStudio.Provider", "", Nothing)
-            Return VelratoReportProviderResult.Failed(VelratoReportProviderState.Unavailable,
+            Return SilaReportProviderResult.Failed(VelratoReportProviderState.Unavailable,
                 "تعذر تنفيذ الاستعلام الأصيل.")
         End Try
     End Function

@@ -211,8 +211,8 @@ Public Class FrmWelvezoDriver
         SaveStatus.ReportNew()
     End Sub
 
-    Private Function BuildPrintFrame() As SilaReportFrameInfo
-        Dim frame = New SilaReportFrameInfo With {
+    Private Function BuildPrintFrame() As VelratoReportFrameInfo
+        Dim frame = New VelratoReportFrameInfo With {
             .Title = "السائقين",
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

@@ -152,8 +152,8 @@ Public Class FrmWelvezoNaqlList
 
     '-----------------------------------------------
 
-    Private Function BuildPrintFrame() As SilaReportFrameInfo
-        Dim info As New SilaReportFrameInfo() With {
+    Private Function BuildPrintFrame() As VelratoReportFrameInfo
+        Dim info As New VelratoReportFrameInfo() With {
             .Title = "أسماء قوائم النقل",
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now

@@ -149,7 +149,7 @@ Partial Public Class FrmWhatsAppCenter
         End Try
     End Sub
 
-    Private Sub PopulateQueueTechnicalDetails(detail As SilaWhatsAppQueueDetailSummary)
+    Private Sub PopulateQueueTechnicalDetails(detail As VelratoWhatsAppQueueDetailSummary)
         If detail Is Nothing Then
             Return
         End If
@@ -402,14 +402,14 @@ Partial Public Class FrmWhatsAppCenter
         _bulkAttachmentSnapshot = Nothing
     End Sub
 
-    Private Function AllBulkRows() As List(Of SilaWhatsAppImportRow)
+    Private Function AllBulkRows() As List(Of VelratoWhatsAppImportRow)
         ' Accepted rows come first, then rejected ones, in a new list separate from both fields.
-        Dim rows As New List(Of SilaWhatsAppImportRow)(_bulkRows)
+        Dim rows As New List(Of VelratoWhatsAppImportRow)(_bulkRows)
         rows.AddRange(_bulkRejectedRows)
         Return rows
     End Function
 
-    Private Sub AssignBulkImportResult(result As SilaWhatsAppImportResult)
+    Private Sub AssignBulkImportResult(result As VelratoWhatsAppImportResult)
         If result Is Nothing Then
             Throw New ArgumentNullException(NameOf(result))
         End If
@@ -418,8 +418,8 @@ Partial Public Class FrmWhatsAppCenter
         ' late results are not applied to the new rows.
         CancelBulkVerificationForMutation()
         ' Missing lists become empty so later code never sees Nothing.
-        _bulkRows = If(result.Rows, New List(Of SilaWhatsAppImportRow)())
-        _bulkRejectedRows = If(result.RejectedRows, New List(Of SilaWhatsAppImportRow)())
+        _bulkRows = If(result.Rows, New List(Of VelratoWhatsAppImportRow)())
+        _bulkRejectedRows = If(result.RejectedRows, New List(Of VelratoWhatsAppImportRow)())
         InvalidateBulkPreview()
     End Sub
 
@@ -444,12 +444,12 @@ Partial Public Class FrmWhatsAppCenter
     ''' Only the identity fields are copied, so later edits to the live row do not alter the
     ''' snapshot used to match results.
     ''' </summary>
-    Private Shared Function CreateBulkVerificationSnapshot(row As SilaWhatsAppImportRow) As SilaWhatsAppImportRow
+    Private Shared Function CreateBulkVerificationSnapshot(row As VelratoWhatsAppImportRow) As VelratoWhatsAppImportRow
         If row Is Nothing Then
             Return Nothing
         End If
 
-        Return New SilaWhatsAppImportRow() With {
+        Return New VelratoWhatsAppImportRow() With {
             .ImportRowId = row.ImportRowId,
             .AccountId = row.AccountId,
             .RecipientE164 = row.RecipientE164,
@@ -458,7 +458,7 @@ Partial Public Class FrmWhatsAppCenter
         }
     End Function
 
-    Private Function TryApplyBulkVerificationResult(expected As SilaWhatsAppImportRow, state As SilaWhatsAppPhoneVerificationState, verificationGeneration As Long) As Boolean
+    Private Function TryApplyBulkVerificationResult(expected As VelratoWhatsAppImportRow, state As SilaWhatsAppPhoneVerificationState, verificationGeneration As Long) As Boolean
         ' False when the row is gone, the rows generation has moved on, or the form is closing or
         ' disposed.
         Dim index = _bulkRows.FindIndex(Function(candidate) SilaWhatsAppCenterPresenter.IsSameBulkVerificationSnapshot(expected, candidate))
@@ -488,8 +488,8 @@ Partial Public Class FrmWhatsAppCenter
 
         Return True
     End Function
-    Private Function BuildBatchOptions() As SilaWhatsAppBatchOptions
-        Dim options As New SilaWhatsAppBatchOptions() With {
+    Private Function BuildBatchOptions() As VelratoWhatsAppBatchOptions
+        Dim options As New VelratoWhatsAppBatchOptions() With {
             .BatchId = Guid.Empty,
             .ValidateNumbers = ChkBulkValidateNumbers.Checked,
             .RetryDefiniteFailures = ChkBulkRetryDefiniteFailures.Checked,
@@ -611,8 +611,8 @@ Partial Public Class FrmWhatsAppCenter
         End Select
     End Function
 
-    Private Shared Function ReadCsv(pathValue As String) As List(Of SilaWhatsAppImportInput)
-        Dim result As New List(Of SilaWhatsAppImportInput)
+    Private Shared Function ReadCsv(pathValue As String) As List(Of VelratoWhatsAppImportInput)
+        Dim result As New List(Of VelratoWhatsAppImportInput)
         Dim lines = File.ReadAllLines(pathValue, System.Text.Encoding.UTF8)
         For index = 1 To lines.Length - 1
             Dim values = SilaWhatsAppCenterPresenter.ParseCsvLine(lines(index))
@@ -620,7 +620,7 @@ Partial Public Class FrmWhatsAppCenter
                 Dim accountId As Long
                 ' An unparseable account id leaves 0, and parsing uses the current culture.
                 Long.TryParse(values(0).Trim(), accountId)
-                result.Add(New SilaWhatsAppImportInput() With {
+                result.Add(New VelratoWhatsAppImportInput() With {
                     .AccountId = accountId,
                     .Name = values(1).Trim(),
                     .Phone = values(2).Trim(),
@@ -631,8 +631,8 @@ Partial Public Class FrmWhatsAppCenter
         Return result
     End Function
 
-    Private Shared Function ReadExcel(pathValue As String) As List(Of SilaWhatsAppImportInput)
-        Dim result As New List(Of SilaWhatsAppImportInput)
+    Private Shared Function ReadExcel(pathValue As String) As List(Of VelratoWhatsAppImportInput)
+        Dim result As New List(Of VelratoWhatsAppImportInput)
         ' FileShare.ReadWrite lets the workbook be read while another program still has it open.
         Using stream = File.Open(pathValue, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
             Using reader = ExcelDataReader.ExcelReaderFactory.CreateReader(stream)
@@ -645,7 +645,7 @@ Partial Public Class FrmWhatsAppCenter
                     End If
                     Dim accountId As Long
                     Long.TryParse(Convert.ToString(reader.GetValue(0), CultureInfo.InvariantCulture), accountId)
-                    result.Add(New SilaWhatsAppImportInput() With {
+                    result.Add(New VelratoWhatsAppImportInput() With {
                         .AccountId = accountId,
                         .Name = Convert.ToString(reader.GetValue(1), CultureInfo.InvariantCulture),
                         .Phone = Convert.ToString(reader.GetValue(2), CultureInfo.InvariantCulture),

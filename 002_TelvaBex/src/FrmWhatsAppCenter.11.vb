@@ -532,14 +532,14 @@ Partial Public Class FrmWhatsAppCenter
     ''' <summary>
     ''' A session counts only if the record exists and carries a non-blank SessionId.
     ''' </summary>
-    Private Shared Function HasSessionId(state As VelratoWhatsAppCenterDeviceState) As Boolean
+    Private Shared Function HasSessionId(state As SilaWhatsAppCenterDeviceState) As Boolean
         Return state IsNot Nothing AndAlso
                state.Exists AndAlso
                Not String.IsNullOrWhiteSpace(state.SessionId)
     End Function
 
     Friend Shared Function ConnectionSentence(
-            state As VelratoWhatsAppCenterDeviceState,
+            state As SilaWhatsAppCenterDeviceState,
             pendingDeletion As Boolean,
             isAdministrator As Boolean) As String
         ' A pending deletion takes precedence over any session state, because a new session cannot
@@ -581,7 +581,7 @@ Partial Public Class FrmWhatsAppCenter
     ''' <summary>
     ''' The first matching note wins, so the order of the branches below decides the message.
     ''' </summary>
-    Private Sub ApplySessionAvailability(state As VelratoWhatsAppCenterDeviceState)
+    Private Sub ApplySessionAvailability(state As SilaWhatsAppCenterDeviceState)
         _lastDeviceState = state
         Dim admin = _runtime IsNot Nothing AndAlso VelratoWorkspaceEffectiveAccessPolicy.IsAdministrator(_authenticatedUserNumber)
         Dim lacksSession = state Is Nothing OrElse Not state.Exists

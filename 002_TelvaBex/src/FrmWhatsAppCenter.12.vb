@@ -158,7 +158,7 @@ Partial Public Class FrmWhatsAppCenter
             Try
                 ' The enqueue runs off the UI thread. The continuation resumes on the form's
                 ' context, so the file and preview updates below stay on the UI thread.
-                Dim job As VelratoWhatsAppOutboxJob = Await Task.Run(Function() EnqueueArchiveFile(archiveFile, accountIdValue))
+                Dim job As SilaWhatsAppOutboxJob = Await Task.Run(Function() EnqueueArchiveFile(archiveFile, accountIdValue))
                 archiveFile.OutboxId = job.OutboxId
                 archiveFile.ResultText = "في الطابور — " & archiveFile.OutboxId.ToString() & job.AccountPhoneSaveNote
             Catch ex As Exception

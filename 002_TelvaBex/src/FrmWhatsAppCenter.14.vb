@@ -36,7 +36,7 @@ Partial Public Class FrmWhatsAppCenter
         Try
             EnsureIndependentDevice()
             SetStatus("جارٍ إنشاء الجلسة وتجهيز رمز الربط...")
-            Dim createdSession = Await _runtime.CreateSessionAsync(New SilaWhatsAppSessionCreateRequest With {
+            Dim createdSession = Await _runtime.CreateSessionAsync(New VelratoWhatsAppSessionCreateRequest With {
                 .Name = TxtSessionName.Text.Trim(),
                 .PhoneNumber = normalizedPhone
             }, _uiCancellation.Token)

@@ -106,7 +106,7 @@ Partial Public Class FrmWhatsAppCenter
             Return
         End If
 
-        Dim request As VelratoWhatsAppSessionUpdateRequest = Nothing
+        Dim request As SilaWhatsAppSessionUpdateRequest = Nothing
         Try
             Dim proxyAddress As String = OptionalText(TxtProxyAddress.Text)
             ' The proxy text goes into a local before ClearSensitiveInput runs, so the request is

@@ -28,7 +28,7 @@ Partial Public Class FrmWhatsAppCenter
         ' stale results.
         Dim loadVersion = Threading.Interlocked.Increment(_logLoadVersion)
         SetLogLoading(True)
-        Dim loadedPage As VelratoWhatsAppSessionLogPage = Nothing
+        Dim loadedPage As SilaWhatsAppSessionLogPage = Nothing
         Dim completed = False
         Dim shouldShowFailure = False
         Try

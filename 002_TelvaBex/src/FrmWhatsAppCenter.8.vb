@@ -113,7 +113,7 @@ Partial Public Class FrmWhatsAppCenter
         ApplyAdministratorCommandVisibility()
         Dim hasLegacyBarAccess As Boolean = GlobalVariables.FormAccess("الواتساب", False)
         Dim hasCurrentBarPermission As Boolean = SilaWhatsAppAccessPolicy.HasCurrentBarPermission(_authenticatedUserNumber)
-        Dim accessResult As SilaWhatsAppCenterAccessResult =
+        Dim accessResult As VelratoWhatsAppCenterAccessResult =
             SilaWhatsAppCenterPresenter.EvaluateAccess(_authenticatedUserNumber, hasLegacyBarAccess, hasCurrentBarPermission)
         If accessResult.Allowed Then Return True
 
@@ -430,7 +430,7 @@ Partial Public Class FrmWhatsAppCenter
         Return True
     End Function
 
-    Private Function GetOrCreateIndividualPreview() As SilaWhatsAppCommandPreview
+    Private Function GetOrCreateIndividualPreview() As VelratoWhatsAppCommandPreview
         Dim requestedSessionId As Long
         If Not Long.TryParse(AccountId.Text, NumberStyles.Integer, CultureInfo.InvariantCulture, requestedSessionId) OrElse
            requestedSessionId <= 0 Then
@@ -512,7 +512,7 @@ Partial Public Class FrmWhatsAppCenter
             dialog.Filter = "CSV أو Excel|*.csv;*.xlsx;*.xls"
             If dialog.ShowDialog(Me) <> DialogResult.OK Then Return
             Try
-                Dim inputs As List(Of SilaWhatsAppImportInput) =
+                Dim inputs As List(Of VelratoWhatsAppImportInput) =
                     If(String.Equals(Path.GetExtension(dialog.FileName), ".csv", StringComparison.OrdinalIgnoreCase), ReadCsv(dialog.FileName), ReadExcel(dialog.FileName))
                 Dim decision As DialogResult = DevExpress.XtraEditors.XtraMessageBox.Show(
                     "اختر نعم لدمج الملف مع القائمة الحالية، أو لا لاستبدالها، أو إلغاء لتركها دون تغيير.",
@@ -523,7 +523,7 @@ Partial Public Class FrmWhatsAppCenter
                 If decision = DialogResult.Cancel Then Return
                 Dim mode As SilaWhatsAppImportMode = If(decision = DialogResult.Yes, SilaWhatsAppImportMode.Merge, SilaWhatsAppImportMode.Replace)
                 ' Merge passes the current rows; Replace starts from an empty list.
-                Dim result As SilaWhatsAppImportResult = SilaWhatsAppCenterPresenter.ApplyImport(If(mode = SilaWhatsAppImportMode.Merge, AllBulkRows(), New List(Of SilaWhatsAppImportRow)()), inputs, mode)
+                Dim result As VelratoWhatsAppImportResult = SilaWhatsAppCenterPresenter.ApplyImport(If(mode = SilaWhatsAppImportMode.Merge, AllBulkRows(), New List(Of VelratoWhatsAppImportRow)()), inputs, mode)
                 AssignBulkImportResult(result)
                 BindBulkRows()
             Catch ex As Exception
@@ -538,7 +538,7 @@ Partial Public Class FrmWhatsAppCenter
         BulkGrid.DataSource = Nothing
         BulkGrid.DataSource = AllBulkRows()
         ConfigureBulkColumns()
-        Dim summary As SilaWhatsAppBulkReviewSummary = SilaWhatsAppCenterPresenter.BuildReviewSummary(AllBulkRows())
+        Dim summary As VelratoWhatsAppBulkReviewSummary = SilaWhatsAppCenterPresenter.BuildReviewSummary(AllBulkRows())
         ' The rejected count comes from _bulkRejectedRows, not from the review summary.
         LblBulkReview.Text = "جاهز للإضافة: " & summary.EligibleSelectedCount.ToString(CultureInfo.InvariantCulture) &
             " — مرفوض ظاهر: " & _bulkRejectedRows.Count.ToString(CultureInfo.InvariantCulture) &
@@ -550,7 +550,7 @@ Partial Public Class FrmWhatsAppCenter
         ' Running verification is cancelled before the selection changes.
         CancelBulkVerificationForMutation()
         ' Only eligible rows are selected, while Deselect All clears every row.
-        For Each row As SilaWhatsAppImportRow In _bulkRows.Where(Function(item) item.IsEligible)
+        For Each row As VelratoWhatsAppImportRow In _bulkRows.Where(Function(item) item.IsEligible)
             row.Selected = True
         Next
         BindBulkRows()
@@ -558,7 +558,7 @@ Partial Public Class FrmWhatsAppCenter
 
     Private Sub BtnDeselectAll_Click(sender As Object, e As EventArgs) Handles BtnDeselectAll.Click
         CancelBulkVerificationForMutation()
-        For Each row As SilaWhatsAppImportRow In AllBulkRows()
+        For Each row As VelratoWhatsAppImportRow In AllBulkRows()
             row.Selected = False
         Next
         BindBulkRows()
@@ -571,7 +571,7 @@ Partial Public Class FrmWhatsAppCenter
     End Sub
 
     Private Sub BtnRemoveRows_Click(sender As Object, e As EventArgs) Handles BtnRemoveRows.Click
-        Dim row As SilaWhatsAppImportRow = TryCast(BulkView.GetFocusedRow(), SilaWhatsAppImportRow)
+        Dim row As VelratoWhatsAppImportRow = TryCast(BulkView.GetFocusedRow(), VelratoWhatsAppImportRow)
         If row Is Nothing Then Return
         CancelBulkVerificationForMutation()
         ' Rows are removed by reference from both lists, so an equal but separate row stays.
@@ -611,7 +611,7 @@ Partial Public Class FrmWhatsAppCenter
 
             Try
                 Dim recipient As SilaWhatsAppRecipientEditModel = recipientResult.Model
-                Dim result As SilaWhatsAppImportResult =
+                Dim result As VelratoWhatsAppImportResult =
                     SilaWhatsAppCenterPresenter.AddManualRecipient(AllBulkRows(), recipient.Name, recipient.Phone, Math.Max(0L, preferredAccountId))
                 AssignBulkImportResult(result)
                 BindBulkRows()

@@ -4,11 +4,11 @@ Partial Public Class FrmWhatsAppCenter
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private _authenticatedUserNumber As Long = -1
-    Private _bulkRows As New List(Of SilaWhatsAppImportRow)()
-    Private _bulkRejectedRows As New List(Of SilaWhatsAppImportRow)()
-    ReadOnly _individualPreviewCycle As New SilaWhatsAppPreviewCycle()
+    Private _bulkRows As New List(Of VelratoWhatsAppImportRow)()
+    Private _bulkRejectedRows As New List(Of VelratoWhatsAppImportRow)()
+    ReadOnly _individualPreviewCycle As New VelratoWhatsAppPreviewCycle()
     Private _individualVerificationState As SilaWhatsAppPhoneVerificationState = SilaWhatsAppPhoneVerificationState.NotRequested
-    ReadOnly _batchCommandCycle As New SilaWhatsAppBatchCommandCycle()
+    ReadOnly _batchCommandCycle As New VelratoWhatsAppBatchCommandCycle()
     ReadOnly _uiCancellation As New CancellationTokenSource()
     ReadOnly _railWanted As New HashSet(Of DevExpress.XtraEditors.SimpleButton)()
     ReadOnly _railTab As New Dictionary(Of DevExpress.XtraEditors.SimpleButton, DevExpress.XtraTab.XtraTabPage)()

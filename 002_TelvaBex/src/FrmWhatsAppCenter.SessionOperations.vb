@@ -326,7 +326,7 @@ Partial Public Class FrmWhatsAppCenter
         End Try
     End Sub
 
-    Private Sub ApplyRecoveryState(ByVal status As VelratoWhatsAppSessionRecoveryStatus)
+    Private Sub ApplyRecoveryState(ByVal status As SilaWhatsAppSessionRecoveryStatus)
         ' A null status counts as nothing pending. The resolve buttons appear only in the Prepared
         ' state.
         Dim pending = status IsNot Nothing AndAlso status.Pending
@@ -355,8 +355,8 @@ Partial Public Class FrmWhatsAppCenter
         Return If(String.IsNullOrWhiteSpace(value), Nothing, value.Trim())
     End Function
 
-    Private Function BuildSessionUpdateRequest(ByVal proxySnapshot As String) As VelratoWhatsAppSessionUpdateRequest
-        Return New VelratoWhatsAppSessionUpdateRequest With {
+    Private Function BuildSessionUpdateRequest(ByVal proxySnapshot As String) As SilaWhatsAppSessionUpdateRequest
+        Return New SilaWhatsAppSessionUpdateRequest With {
             .Name = OptionalText(TxtSettingsSessionName.Text),
             .PhoneNumber = OptionalText(TxtSettingsPhone.Text),
             .AccountProtection = TriStateValue(CmbAccountProtection.SelectedIndex),
@@ -371,7 +371,7 @@ Partial Public Class FrmWhatsAppCenter
         }
     End Function
 
-    Private Shared Function IsEmptyUpdate(ByVal request As VelratoWhatsAppSessionUpdateRequest) As Boolean
+    Private Shared Function IsEmptyUpdate(ByVal request As SilaWhatsAppSessionUpdateRequest) As Boolean
         ' A null request is not considered empty.
         Return request IsNot Nothing AndAlso request.Name Is Nothing AndAlso request.PhoneNumber Is Nothing AndAlso
             Not request.AccountProtection.HasValue AndAlso Not request.LogMessages.HasValue AndAlso
@@ -408,7 +408,7 @@ Partial Public Class FrmWhatsAppCenter
         Call ReloadLogsPage(1)
     End Sub
 
-    Friend Function TryApplyLogPage(ByVal page As VelratoWhatsAppSessionLogPage, ByVal requestVersion As Long, ByVal cancellationToken As Threading.CancellationToken) As Boolean
+    Friend Function TryApplyLogPage(ByVal page As SilaWhatsAppSessionLogPage, ByVal requestVersion As Long, ByVal cancellationToken As Threading.CancellationToken) As Boolean
         ' A response is applied only if its version still equals `_logLoadVersion`, so a slow
         ' reply to an earlier request cannot overwrite a newer page. `Interlocked.Read` gives an
         ' atomic 64-bit read of a counter that other threads may change. Returns False whenever
@@ -419,7 +419,7 @@ Partial Public Class FrmWhatsAppCenter
         Return True
     End Function
 
-    Friend Sub ApplyLogPage(ByVal page As VelratoWhatsAppSessionLogPage)
+    Friend Sub ApplyLogPage(ByVal page As SilaWhatsAppSessionLogPage)
         If page Is Nothing Then Return
         ' Server values are clamped: CurrentPage 0, LastPage 0 and PerPage 0 give page 1 of 1 and
         ' keep the old page size. PerPage 250 gives 100.

@@ -31,8 +31,8 @@ Partial Public Class FrmWhatsAppCenter
     ''' Reference fields below start as Nothing and Boolean fields start as False until something
     ''' assigns them.
     ''' </summary>
-    Private _runtime As VelratoWhatsAppCenterRuntime
-    Private _archiveFiles As List(Of VelratoWhatsAppArchiveFile)
+    Private _runtime As SilaWhatsAppCenterRuntime
+    Private _archiveFiles As List(Of SilaWhatsAppArchiveFile)
     Private _archiveRecipient As String
     Private _archiveMessage As String
     ''' <summary>
@@ -51,10 +51,10 @@ Partial Public Class FrmWhatsAppCenter
     ''' A delegate field that has not been assigned is Nothing. Invoking it in that state throws
     ''' NullReferenceException, so it has to be set before first use.
     ''' </summary>
-    Private _deviceStateReader As Func(Of VelratoWhatsAppCenterDeviceState)
+    Private _deviceStateReader As Func(Of SilaWhatsAppCenterDeviceState)
     Private _individualPreview As VelratoWhatsAppCommandPreview
-    Private _individualAttachmentSnapshot As VelratoWhatsAppOutboxAttachment
-    Private _individualPreparedAttachment As VelratoWhatsAppOutboxAttachment
+    Private _individualAttachmentSnapshot As SilaWhatsAppOutboxAttachment
+    Private _individualPreparedAttachment As SilaWhatsAppOutboxAttachment
     Private _individualAttachmentPath As String
     Private _individualPreparedSourceKind As String
     Private _individualPreparedSourceId As String
@@ -67,7 +67,7 @@ Partial Public Class FrmWhatsAppCenter
     Private _individualVerificationInFlight As Boolean
     Private _individualCommandInFlight As Boolean
     Private _bulkPreview As VelratoWhatsAppBatchCommandPreview
-    Private _bulkAttachmentSnapshot As VelratoWhatsAppOutboxAttachment
+    Private _bulkAttachmentSnapshot As SilaWhatsAppOutboxAttachment
     Private _bulkAttachmentPath As String
     Private _bulkPreviewFingerprint As String
     Private _bulkCommitInFlight As Boolean
@@ -106,7 +106,7 @@ Partial Public Class FrmWhatsAppCenter
     ''' <summary>
     ''' Nothing until a device state has been stored, so readers must allow for that case.
     ''' </summary>
-    Private _lastDeviceState As VelratoWhatsAppCenterDeviceState
+    Private _lastDeviceState As SilaWhatsAppCenterDeviceState
     Private _readIncomingConfirmed As Boolean
     ''' <summary>
     ''' Replaceable like _bulkVerificationCancellation. The same rule applies: once cancelled, a

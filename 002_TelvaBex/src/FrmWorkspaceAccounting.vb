@@ -8,16 +8,16 @@ Imports DevExpress.XtraTab
 
 Public Class FrmWorkspaceAccounting
     Inherits XtraForm
-    Implements IVelratoWorkspaceModuleRoot, IVelratoWorkspaceRefreshableModule, IVelratoWorkspaceActivatableModule,
-               IVelratoWorkspaceModuleLifecycle, IVelratoWorkspacePersistentViewModule
+    Implements ISilaWorkspaceModuleRoot, ISilaWorkspaceRefreshableModule, ISilaWorkspaceActivatableModule,
+               ISilaWorkspaceModuleLifecycle, ISilaWorkspacePersistentViewModule
 
     Private WithEvents _shell As New VelratoWorkspaceModuleShell()
     Private WithEvents dashboard As UcWorkspaceJournalsDashboard
-    Private _myWorkLoads As VelratoWorkspaceMyWorkLoadCoordinator
+    Private _myWorkLoads As SilaWorkspaceMyWorkLoadCoordinator
 
-    Private ReadOnly Property MyWorkLoads As VelratoWorkspaceMyWorkLoadCoordinator
+    Private ReadOnly Property MyWorkLoads As SilaWorkspaceMyWorkLoadCoordinator
         Get
-            If _myWorkLoads Is Nothing Then _myWorkLoads = New VelratoWorkspaceMyWorkLoadCoordinator(myWork)
+            If _myWorkLoads Is Nothing Then _myWorkLoads = New SilaWorkspaceMyWorkLoadCoordinator(myWork)
             Return _myWorkLoads
         End Get
     End Property
@@ -126,7 +126,7 @@ Public Class FrmWorkspaceAccounting
     Private Sub myWork_QuickNewRequested(sheetId As Long, documentType As Integer) Handles myWork.QuickNewRequested
         If _closing OrElse IsDisposed OrElse Disposing Then Return
         Dim itemKey = "barWorkspaceJournalSheet" & sheetId.ToString(CultureInfo.InvariantCulture)
-        Dim item = VelratoWorkspaceDynamicRibbonManager.FindGeneratedItemByKey(_generatedSheetButtons, itemKey)
+        Dim item = SilaWorkspaceDynamicRibbonManager.FindGeneratedItemByKey(_generatedSheetButtons, itemKey)
         ' A quick-new request goes through the generated ribbon button, so the same enabled and
         ' visibility rules apply. A sheet without a button is ignored.
         If item IsNot Nothing AndAlso item.Enabled AndAlso item.Visibility <> BarItemVisibility.Never Then
@@ -137,7 +137,7 @@ Public Class FrmWorkspaceAccounting
     Private ReadOnly _generatedCommandButtons As New List(Of BarButtonItem)()
     Private ReadOnly _generatedCommandGroups As New List(Of RibbonPageGroup)()
     Private ReadOnly _allowedSheetIDs As New List(Of Integer)()
-    Private _dashboardProvider As IVelratoWorkspaceDashboardProvider
+    Private _dashboardProvider As ISilaWorkspaceDashboardProvider
     Private _lifetimeCancellation As New CancellationTokenSource()
     Private _analyticsCancellation As CancellationTokenSource
     Private _movementCancellation As CancellationTokenSource
@@ -148,10 +148,10 @@ Public Class FrmWorkspaceAccounting
     Private _workspaceReady As Boolean
     Private ReadOnly _deferredLoadCoordinator As New VelratoWorkspaceDeferredLoadCoordinator()
     Private ReadOnly _referenceLoadGate As New VelratoWorkspaceReferenceLoadGate()
-    Private ReadOnly _dynamicRibbonManager As New VelratoWorkspaceDynamicRibbonManager()
+    Private ReadOnly _dynamicRibbonManager As New SilaWorkspaceDynamicRibbonManager()
     Private _closing As Boolean
-    Private ReadOnly _autoLoadEligibility As New VelratoWorkspaceAutoLoadEligibility()
-    Private ReadOnly _autoReveal As New VelratoWorkspaceAutoRevealSequence(Of AutoAnalyticsPayload, VelratoWorkspaceMovementPage)() With {
+    Private ReadOnly _autoLoadEligibility As New SilaWorkspaceAutoLoadEligibility()
+    Private ReadOnly _autoReveal As New SilaWorkspaceAutoRevealSequence(Of AutoAnalyticsPayload, VelratoWorkspaceMovementPage)() With {
         .PrepareAnalyticsAsync = AddressOf PrepareAutoAnalyticsAsync,
         .PrepareMovementAsync = AddressOf PrepareAutoMovementAsync,
         .CanCommit = AddressOf CanCommitAutoReveal,
@@ -247,7 +247,7 @@ Public Class FrmWorkspaceAccounting
         Return _canViewDashboard AndAlso dashboard IsNot Nothing AndAlso Not dashboard.IsDisposed
     End Function
 
-    Public Property ModuleDefinition As VelratoWorkspaceModuleDefinition Implements IVelratoWorkspaceModuleRoot.ModuleDefinition
+    Public Property ModuleDefinition As VelratoWorkspaceModuleDefinition Implements ISilaWorkspaceModuleRoot.ModuleDefinition
     Public Property JournalCaption As String = "القيود المالية"
     Public Property JournalSvgImage As SvgImage
     Public Property ReportCaption As String = "تقرير الحركة اليومية"
@@ -345,7 +345,7 @@ Public Class FrmWorkspaceAccounting
                 ' An existing button is reused by its key, so a reload updates captions instead of
                 ' adding duplicates. Buttons whose sheets are no longer allowed are removed at the
                 ' end.
-                Dim button = VelratoWorkspaceDynamicRibbonManager.FindGeneratedItemByKey(_generatedSheetButtons, itemKey)
+                Dim button = SilaWorkspaceDynamicRibbonManager.FindGeneratedItemByKey(_generatedSheetButtons, itemKey)
                 If button Is Nothing Then
                     ' Ids stay unique because MaxItemId is moved past each new id. With MaxItemId
                     ' 2 the new button gets Id 3 and MaxItemId becomes 4.
@@ -369,12 +369,12 @@ Public Class FrmWorkspaceAccounting
                 VelratoWorkspaceRibbonReducePolicy.ApplyItemIcon(button, JournalSvgImage, Nothing, If(ModuleDefinition Is Nothing, Nothing, ModuleDefinition.SvgImage), If(ModuleDefinition Is Nothing, Nothing, ModuleDefinition.RasterImage))
                 ' An empty size leaves the icon size to the ribbon.
                 button.ImageOptions.SvgImageSize = Size.Empty
-                VelratoWorkspaceDynamicRibbonManager.MoveItemLink(pageGroups, groupJournalBooks, button)
+                SilaWorkspaceDynamicRibbonManager.MoveItemLink(pageGroups, groupJournalBooks, button)
             End If
         Next
         ' Any generated sheet button whose key was not seen in this pass is removed, and its click
         ' handler is detached through DetachGeneratedSheetButton.
-        VelratoWorkspaceDynamicRibbonManager.RemoveStaleItems(ribbonAccountingCommands, _generatedSheetButtons, allowedItemKeys, pageGroups, AddressOf DetachGeneratedSheetButton)
+        SilaWorkspaceDynamicRibbonManager.RemoveStaleItems(ribbonAccountingCommands, _generatedSheetButtons, allowedItemKeys, pageGroups, AddressOf DetachGeneratedSheetButton)
     End Sub
 
     Private Sub DetachGeneratedSheetButton(item As BarButtonItem)
@@ -467,7 +467,7 @@ Public Class FrmWorkspaceAccounting
         End If
     End Sub
 
-    Public Sub ActivateWorkspaceView() Implements IVelratoWorkspaceActivatableModule.ActivateWorkspaceView
+    Public Sub ActivateWorkspaceView() Implements ISilaWorkspaceActivatableModule.ActivateWorkspaceView
         If IsDisposed OrElse Disposing Then Return
         pnlRibbonHost.Visible = True
         ribbonAccountingCommands.Visible = True
@@ -480,7 +480,7 @@ Public Class FrmWorkspaceAccounting
     ''' The module is registered as active before the view is activated, because
     ''' RefreshMyWorkIfStale checks IsActiveModule.
     ''' </summary>
-    Private Sub ActivateLifecycle() Implements IVelratoWorkspaceModuleLifecycle.Activate
+    Private Sub ActivateLifecycle() Implements ISilaWorkspaceModuleLifecycle.Activate
         VelratoWorkspaceActiveLoadScheduler.ActivateModule(SchedulerModuleKey)
         ActivateWorkspaceView()
         If _shell.IsIndicatorsVisibleView Then ScheduleIdleAutoLoad()
@@ -490,7 +490,7 @@ Public Class FrmWorkspaceAccounting
     ''' Pending idle work is cancelled first, then in-flight loads, then the scheduler entry.
     ''' Nothing is left to resume once the module is inactive.
     ''' </summary>
-    Private Sub DeactivateLifecycle() Implements IVelratoWorkspaceModuleLifecycle.Deactivate
+    Private Sub DeactivateLifecycle() Implements ISilaWorkspaceModuleLifecycle.Deactivate
         CancelIdleAutoLoad()
         LifecycleCancelPendingLoads()
         CancelMyWorkLoad()
@@ -559,7 +559,7 @@ Public Class FrmWorkspaceAccounting
         VelratoWorkspaceIdleAutoLoadCoordinator.CancelModule(SchedulerModuleKey)
     End Sub
 
-    Private Sub LifecycleCancelPendingLoads() Implements IVelratoWorkspaceModuleLifecycle.CancelPendingLoads
+    Private Sub LifecycleCancelPendingLoads() Implements ISilaWorkspaceModuleLifecycle.CancelPendingLoads
         ' Bumping the version makes any RefreshDashboardAsync still awaiting analytics stop before
         ' it loads movement.
         Interlocked.Increment(_refreshVersion)
@@ -569,13 +569,13 @@ Public Class FrmWorkspaceAccounting
         CancelAndDispose(_movementCancellation)
     End Sub
 
-    Private ReadOnly Property CanEvictModule As Boolean Implements IVelratoWorkspaceModuleLifecycle.CanEvict
+    Private ReadOnly Property CanEvictModule As Boolean Implements ISilaWorkspaceModuleLifecycle.CanEvict
         Get
             Return Not IsDisposed AndAlso Not Disposing
         End Get
     End Property
 
-    Private ReadOnly Property HasPersistentView As Boolean Implements IVelratoWorkspacePersistentViewModule.HasPersistentView
+    Private ReadOnly Property HasPersistentView As Boolean Implements ISilaWorkspacePersistentViewModule.HasPersistentView
         Get
             Return myWork IsNot Nothing AndAlso Not myWork.IsDisposed
         End Get
@@ -740,7 +740,7 @@ Public Class FrmWorkspaceAccounting
     Private Sub ClearGeneratedSheetButtons()
         For Each button In _generatedSheetButtons
             RemoveHandler button.ItemClick, AddressOf JournalSheet_ItemClick
-            VelratoWorkspaceDynamicRibbonManager.RemoveItemLink(groupJournalBooks, button)
+            SilaWorkspaceDynamicRibbonManager.RemoveItemLink(groupJournalBooks, button)
             ribbonAccountingCommands.Items.Remove(button)
             button.Dispose()
         Next
@@ -752,7 +752,7 @@ Public Class FrmWorkspaceAccounting
         For Each button In _generatedCommandButtons
             RemoveHandler button.ItemClick, AddressOf AdditionalCommand_ItemClick
             For Each groupItem In _generatedCommandGroups
-                VelratoWorkspaceDynamicRibbonManager.RemoveItemLink(groupItem, button)
+                SilaWorkspaceDynamicRibbonManager.RemoveItemLink(groupItem, button)
             Next
             ribbonAccountingCommands.Items.Remove(button)
             button.Dispose()
@@ -761,7 +761,7 @@ Public Class FrmWorkspaceAccounting
         ' Each generated group is removed from whichever page holds it, then disposed.
         For Each groupItem In _generatedCommandGroups
             For Each page As RibbonPage In ribbonAccountingCommands.Pages
-                If VelratoWorkspaceDynamicRibbonManager.ContainsGroup(page, groupItem) Then
+                If SilaWorkspaceDynamicRibbonManager.ContainsGroup(page, groupItem) Then
                     page.Groups.Remove(groupItem)
                     Exit For
                 End If
@@ -911,7 +911,7 @@ Public Class FrmWorkspaceAccounting
         End Try
     End Sub
 
-    Public Async Sub RefreshWorkspaceData() Implements IVelratoWorkspaceRefreshableModule.RefreshWorkspaceData
+    Public Async Sub RefreshWorkspaceData() Implements ISilaWorkspaceRefreshableModule.RefreshWorkspaceData
         BeginMyWorkLoad()
         If Not _shell.IsIndicatorsVisibleView OrElse Not IndicatorsViewReady() Then Return
         BeginExplicitLoad()

@@ -15,7 +15,7 @@ Imports System.ComponentModel
 
 Public Class FrmWorkspaceForeignCurrency
     Implements ISilaWorkspaceModuleRoot, ISilaWorkspaceRefreshableModule, ISilaWorkspaceActivatableModule, ISilaWorkspaceModuleLifecycle, ISilaWorkspacePersistentViewModule
-    Public Property ModuleDefinition As SilaWorkspaceModuleDefinition Implements ISilaWorkspaceModuleRoot.ModuleDefinition
+    Public Property ModuleDefinition As VelratoWorkspaceModuleDefinition Implements ISilaWorkspaceModuleRoot.ModuleDefinition
     Public Property CanViewAmounts As Boolean = True
     Private ReadOnly Property SchedulerModuleKey As String
         Get
@@ -29,10 +29,10 @@ Public Class FrmWorkspaceForeignCurrency
     End Property
 
     Public Event EsalRequested(ByVal ownerForm As Form, ByVal formTypeNumber As Integer, ByVal formTitle As String, ByVal selectedEsalID As Long, ByVal selectedDocumentTypeSheet As Integer)
-    Public Event CommandRequested(ByVal ownerForm As Form, ByVal command As SilaWorkspaceCommandDefinition)
+    Public Event CommandRequested(ByVal ownerForm As Form, ByVal command As VelratoWorkspaceCommandDefinition)
 
 
-    Private ReadOnly _provider As New SilaForeignCurrencyWorkspaceDashboardProvider()
+    Private ReadOnly _provider As New VelratoForeignCurrencyWorkspaceDashboardProvider()
     ''' <summary>
     ''' The same provider instance, used through its paged interface for movement pages.
     ''' </summary>
@@ -57,8 +57,8 @@ Public Class FrmWorkspaceForeignCurrency
     Private _canViewDashboard As Boolean
     Private _authorizationInitialized As Boolean
     Private _configuredCanViewAmounts As Boolean
-    Private ReadOnly _deferredLoadCoordinator As New SilaWorkspaceDeferredLoadCoordinator()
-    Private ReadOnly _referenceLoadGate As New SilaWorkspaceReferenceLoadGate()
+    Private ReadOnly _deferredLoadCoordinator As New VelratoWorkspaceDeferredLoadCoordinator()
+    Private ReadOnly _referenceLoadGate As New VelratoWorkspaceReferenceLoadGate()
     Private ReadOnly _dynamicRibbonManager As New SilaWorkspaceDynamicRibbonManager()
     Private _closing As Boolean
     Private ReadOnly _autoLoadEligibility As New SilaWorkspaceAutoLoadEligibility()
@@ -98,15 +98,15 @@ Public Class FrmWorkspaceForeignCurrency
                Not IsDisposed AndAlso Not Disposing AndAlso
                _shell.IsIndicatorsVisibleView
     End Function
-    Private ReadOnly _autoReveal As New SilaWorkspaceAutoRevealSequence(Of AutoSummaryPayload, SilaWorkspaceMovementPage) With {
+    Private ReadOnly _autoReveal As New SilaWorkspaceAutoRevealSequence(Of AutoSummaryPayload, VelratoWorkspaceMovementPage) With {
         .PrepareAnalyticsAsync = AddressOf PrepareAutoSummaryAsync,
         .PrepareMovementAsync = AddressOf PrepareAutoMovementAsync,
         .CanCommit = AddressOf CanCommitAutoReveal,
         .CommitReveal = AddressOf CommitAutoReveal
     }
-    Private WithEvents _shell As New SilaWorkspaceModuleShell()
+    Private WithEvents _shell As New VelratoWorkspaceModuleShell()
     Private ReadOnly _myWorkCommands As New SilaWorkspaceMyWorkCommandList()
-    Private _displayedModule As SilaWorkspaceModuleDefinition
+    Private _displayedModule As VelratoWorkspaceModuleDefinition
 
     Public Sub New()
         InitializeComponent()
@@ -130,7 +130,7 @@ Public Class FrmWorkspaceForeignCurrency
     ''' Layout is suspended so the summary and the first movement page appear together in one pass.
     ''' Finally resumes layout even if a bind throws.
     ''' </summary>
-    Private Sub CommitAutoReveal(ByVal payload As AutoSummaryPayload, ByVal page As SilaWorkspaceMovementPage)
+    Private Sub CommitAutoReveal(ByVal payload As AutoSummaryPayload, ByVal page As VelratoWorkspaceMovementPage)
         moduleDashboard.SuspendLayout()
         Try
             moduleDashboard.BindSnapshot(payload.Snapshot)
@@ -171,12 +171,12 @@ Public Class FrmWorkspaceForeignCurrency
         RefreshMyWorkCommands(_displayedModule)
     End Sub
 
-    Private Sub BindDisplayedModule(ByVal displayModule As SilaWorkspaceModuleDefinition)
+    Private Sub BindDisplayedModule(ByVal displayModule As VelratoWorkspaceModuleDefinition)
         workspaceRibbonSurface.BindModule(displayModule)
         RefreshMyWorkCommands(displayModule)
     End Sub
 
-    Private Sub RefreshMyWorkCommands(ByVal displayModule As SilaWorkspaceModuleDefinition)
+    Private Sub RefreshMyWorkCommands(ByVal displayModule As VelratoWorkspaceModuleDefinition)
         ' _displayedModule is updated only when binding proceeds, so a theme change rebuilds the
         ' last bound commands at the current DPI.
         If _closing OrElse IsDisposed OrElse Disposing OrElse myWork Is Nothing OrElse myWork.IsDisposed OrElse displayModule Is Nothing Then Return
@@ -260,8 +260,8 @@ Public Class FrmWorkspaceForeignCurrency
     ''' SheetIDs 7 and 3 under type 19 give "Currency.19.3" with ItemOrder 1 and "Currency.19.7"
     ''' with ItemOrder 2. A type with no allowed source command or no sheets gets no group.
     ''' </summary>
-    Private Function BuildDisplayModule(ByVal sheets As DataTable, ByVal names As DataTable) As SilaWorkspaceModuleDefinition
-        Dim displayModule As New SilaWorkspaceModuleDefinition() With {
+    Private Function BuildDisplayModule(ByVal sheets As DataTable, ByVal names As DataTable) As VelratoWorkspaceModuleDefinition
+        Dim displayModule As New VelratoWorkspaceModuleDefinition() With {
             .Key = ModuleDefinition.Key,
             .Caption = ModuleDefinition.Caption,
             .Description = ModuleDefinition.Description,
@@ -270,9 +270,9 @@ Public Class FrmWorkspaceForeignCurrency
             .DashboardProviderKey = ModuleDefinition.DashboardProviderKey
         }
         For Each documentType As Integer In New Integer() {19, 20}
-            Dim sourceCommand As SilaWorkspaceCommandDefinition = FindDocumentCommand(documentType)
+            Dim sourceCommand As VelratoWorkspaceCommandDefinition = FindDocumentCommand(documentType)
             If sourceCommand Is Nothing OrElse Not sourceCommand.Allowed Then Continue For
-            Dim commandGroup As New SilaWorkspaceCommandGroupDefinition() With {
+            Dim commandGroup As New VelratoWorkspaceCommandGroupDefinition() With {
                 .Key = "Currency." & documentType.ToString(CultureInfo.InvariantCulture),
                 .Caption = DocumentTypeName(names, documentType),
                 .DisplayOrder = documentType
@@ -282,7 +282,7 @@ Public Class FrmWorkspaceForeignCurrency
             Dim itemOrder As Integer = 0
             For Each row As DataRow In rows
                 itemOrder += 1
-                commandGroup.Commands.Add(New SilaWorkspaceCommandDefinition() With {
+                commandGroup.Commands.Add(New VelratoWorkspaceCommandDefinition() With {
                     .Key = commandGroup.Key & "." & Convert.ToInt32(row("SheetID"), CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture),
                     .Caption = Convert.ToString(row("SheetName")).Trim(),
                     .DisplayCaption = Convert.ToString(row("SheetName")).Trim(),
@@ -295,7 +295,7 @@ Public Class FrmWorkspaceForeignCurrency
                     .RibbonStyle = DevExpress.XtraBars.Ribbon.RibbonItemStyles.Large,
                     .SheetID = Convert.ToInt32(row("SheetID"), CultureInfo.InvariantCulture),
                     .BaseDocumentType = documentType,
-                    .DocumentInfo = New SilaWorkspaceDocumentCommandInfo() With {.DocumentType = documentType}
+                    .DocumentInfo = New VelratoWorkspaceDocumentCommandInfo() With {.DocumentType = documentType}
                 })
             Next
             If commandGroup.Commands.Count > 0 Then displayModule.Groups.Add(commandGroup)
@@ -309,12 +309,12 @@ Public Class FrmWorkspaceForeignCurrency
     ''' they always follow the currency groups at 19 and 20. The two currency commands and types 19
     ''' and 20 are excluded so they do not appear twice.
     ''' </summary>
-    Private Sub AppendAdditionalCommands(ByVal target As SilaWorkspaceModuleDefinition)
+    Private Sub AppendAdditionalCommands(ByVal target As VelratoWorkspaceModuleDefinition)
         If ModuleDefinition Is Nothing OrElse ModuleDefinition.Groups Is Nothing Then Return
         Dim displayOrder As Integer = 1000
-        For Each sourceGroup As SilaWorkspaceCommandGroupDefinition In ModuleDefinition.Groups.OrderBy(Function(commandGroup) commandGroup.DisplayOrder)
+        For Each sourceGroup As VelratoWorkspaceCommandGroupDefinition In ModuleDefinition.Groups.OrderBy(Function(commandGroup) commandGroup.DisplayOrder)
             If sourceGroup Is Nothing OrElse sourceGroup.Commands Is Nothing Then Continue For
-            Dim commands As List(Of SilaWorkspaceCommandDefinition) = sourceGroup.Commands.Where(Function(command)
+            Dim commands As List(Of VelratoWorkspaceCommandDefinition) = sourceGroup.Commands.Where(Function(command)
                     Dim itemName As String = If(command Is Nothing OrElse command.SourceItem Is Nothing, String.Empty, command.SourceItem.Name)
                     Return command IsNot Nothing AndAlso command.Allowed AndAlso
                         Not String.Equals(itemName, "BarCurrencyEsalShra", StringComparison.OrdinalIgnoreCase) AndAlso
@@ -323,7 +323,7 @@ Public Class FrmWorkspaceForeignCurrency
                 End Function).ToList()
             If commands.Count = 0 Then Continue For
             displayOrder += 1
-            Dim additionalGroup As New SilaWorkspaceCommandGroupDefinition() With {
+            Dim additionalGroup As New VelratoWorkspaceCommandGroupDefinition() With {
                 .Key = "Additional." & sourceGroup.Key,
                 .Caption = sourceGroup.Caption,
                 .DisplayOrder = displayOrder,
@@ -338,11 +338,11 @@ Public Class FrmWorkspaceForeignCurrency
     ''' Matches on document type or on the source item name, and the first match in group order
     ''' wins. Type 19 maps to BarCurrencyEsalShra; any other type maps to BarCurrencyEsalPay.
     ''' </summary>
-    Private Function FindDocumentCommand(ByVal documentType As Integer) As SilaWorkspaceCommandDefinition
+    Private Function FindDocumentCommand(ByVal documentType As Integer) As VelratoWorkspaceCommandDefinition
         If ModuleDefinition Is Nothing OrElse ModuleDefinition.Groups Is Nothing Then Return Nothing
         Dim itemName As String = If(documentType = 19, "BarCurrencyEsalShra", "BarCurrencyEsalPay")
-        Dim validGroups As IEnumerable(Of SilaWorkspaceCommandGroupDefinition) = ModuleDefinition.Groups.Where(Function(commandGroup) commandGroup IsNot Nothing AndAlso commandGroup.Commands IsNot Nothing)
-        Dim allCommands As IEnumerable(Of SilaWorkspaceCommandDefinition) = validGroups.SelectMany(Function(commandGroup) commandGroup.Commands)
+        Dim validGroups As IEnumerable(Of VelratoWorkspaceCommandGroupDefinition) = ModuleDefinition.Groups.Where(Function(commandGroup) commandGroup IsNot Nothing AndAlso commandGroup.Commands IsNot Nothing)
+        Dim allCommands As IEnumerable(Of VelratoWorkspaceCommandDefinition) = validGroups.SelectMany(Function(commandGroup) commandGroup.Commands)
         Return allCommands.FirstOrDefault(Function(command) command IsNot Nothing AndAlso
             ((command.DocumentInfo IsNot Nothing AndAlso command.DocumentInfo.DocumentType = documentType) OrElse
              (command.SourceItem IsNot Nothing AndAlso String.Equals(command.SourceItem.Name, itemName, StringComparison.OrdinalIgnoreCase))))
@@ -411,10 +411,10 @@ Public Class FrmWorkspaceForeignCurrency
                Not _closing AndAlso Not IsDisposed AndAlso Not Disposing AndAlso
                SilaWorkspaceActiveLoadScheduler.IsActiveModule(SchedulerModuleKey)
     End Function
-    Private Sub workspaceRibbonSurface_CommandRequested(ByVal command As SilaWorkspaceCommandDefinition) Handles workspaceRibbonSurface.CommandRequested
+    Private Sub workspaceRibbonSurface_CommandRequested(ByVal command As VelratoWorkspaceCommandDefinition) Handles workspaceRibbonSurface.CommandRequested
         ExecuteModuleCommand(command)
     End Sub
-    Private Sub ExecuteModuleCommand(ByVal command As SilaWorkspaceCommandDefinition)
+    Private Sub ExecuteModuleCommand(ByVal command As VelratoWorkspaceCommandDefinition)
         If command Is Nothing OrElse Not command.Allowed OrElse Not command.Enabled Then Return
         ' Sheet commands recheck the refreshed authorization at click time and raise EsalRequested
         ' with ID 0. Other commands are forwarded unchanged.
@@ -440,7 +440,7 @@ Public Class FrmWorkspaceForeignCurrency
         Return True
     End Function
 
-    Private Function MatchesCurrentDateSelection(ByVal context As SilaWorkspaceModuleDashboardContext) As Boolean
+    Private Function MatchesCurrentDateSelection(ByVal context As VelratoWorkspaceModuleDashboardContext) As Boolean
         If context Is Nothing OrElse moduleDashboard Is Nothing Then Return False
         Dim selection = moduleDashboard.CurrentDateRangeSelection
         ' No selection counts as a match.
@@ -526,7 +526,7 @@ Public Class FrmWorkspaceForeignCurrency
     ''' Every dashboard context gets the authorization scope. Amount visibility can only be narrowed
     ''' here, never widened.
     ''' </summary>
-    Private Sub ApplyScopeToContext(ByVal context As SilaWorkspaceModuleDashboardContext)
+    Private Sub ApplyScopeToContext(ByVal context As VelratoWorkspaceModuleDashboardContext)
         If context IsNot Nothing AndAlso ModuleDefinition IsNot Nothing AndAlso ModuleDefinition.Authorization IsNot Nothing Then
             context.DataScope = ModuleDefinition.Authorization.Scope
             context.CanViewAmounts = context.CanViewAmounts AndAlso ModuleDefinition.Authorization.CanViewAmounts
@@ -557,7 +557,7 @@ Public Class FrmWorkspaceForeignCurrency
 
     Private NotInheritable Class AutoSummaryPayload
         Public Property Snapshot As SilaWorkspaceModuleDashboardSnapshot
-        Public Property Context As SilaWorkspaceModuleDashboardContext
+        Public Property Context As VelratoWorkspaceModuleDashboardContext
     End Class
 
     ''' <summary>
@@ -568,20 +568,20 @@ Public Class FrmWorkspaceForeignCurrency
     Private Async Function RefreshDashboardAsync() As Task
         If Not _canViewDashboard OrElse ModuleDefinition Is Nothing OrElse moduleDashboard Is Nothing OrElse IsDisposed OrElse Disposing OrElse Not IndicatorsViewReady() Then Return
         Dim refreshVersion As Long = Interlocked.Increment(_refreshVersion)
-        Dim context As SilaWorkspaceModuleDashboardContext = moduleDashboard.CreateContext(ModuleDefinition)
+        Dim context As VelratoWorkspaceModuleDashboardContext = moduleDashboard.CreateContext(ModuleDefinition)
         ApplyScopeToContext(context)
         Dim snapshot As SilaWorkspaceModuleDashboardSnapshot = Await PrepareCurrencySnapshotAsync(context, CancellationToken.None)
         If snapshot IsNot Nothing AndAlso Not IsDisposed AndAlso Not Disposing AndAlso MatchesCurrentDateSelection(context) Then
             moduleDashboard.BindSnapshot(snapshot)
         End If
         If Not IsRefreshCurrent(refreshVersion) Then Return
-        Dim page As SilaWorkspaceMovementPage = Await PrepareCurrencyMovementAsync(context, CancellationToken.None)
+        Dim page As VelratoWorkspaceMovementPage = Await PrepareCurrencyMovementAsync(context, CancellationToken.None)
         If page IsNot Nothing AndAlso Not IsDisposed AndAlso Not Disposing AndAlso MatchesCurrentDateSelection(context) Then
             moduleDashboard.BindMovementPage(page)
         End If
     End Function
 
-    Private Async Function PrepareCurrencySnapshotAsync(ByVal context As SilaWorkspaceModuleDashboardContext, ByVal externalToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
+    Private Async Function PrepareCurrencySnapshotAsync(ByVal context As VelratoWorkspaceModuleDashboardContext, ByVal externalToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
         If Not _canViewDashboard OrElse _provider Is Nothing OrElse ModuleDefinition Is Nothing OrElse moduleDashboard Is Nothing OrElse IsDisposed OrElse Disposing Then Return Nothing
         ' Summary and movement loads share _loadCancellation. Starting any load cancels the one
         ' before it, so only one dashboard load is ever live.
@@ -620,7 +620,7 @@ Public Class FrmWorkspaceForeignCurrency
         End Try
     End Function
 
-    Private Async Function PrepareCurrencyMovementAsync(ByVal context As SilaWorkspaceModuleDashboardContext, ByVal externalToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage)
+    Private Async Function PrepareCurrencyMovementAsync(ByVal context As VelratoWorkspaceModuleDashboardContext, ByVal externalToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         If Not _canViewDashboard OrElse _pagedProvider Is Nothing OrElse ModuleDefinition Is Nothing OrElse moduleDashboard Is Nothing OrElse IsDisposed OrElse Disposing Then Return Nothing
         CancelAndDispose(_loadCancellation)
         _loadCancellation = CreateLinkedLoadTokenSource(externalToken)
@@ -630,7 +630,7 @@ Public Class FrmWorkspaceForeignCurrency
         moduleDashboard.SetLoading(True)
         moduleDashboard.ClearError()
         Try
-            Dim page As SilaWorkspaceMovementPage = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(Of SilaWorkspaceMovementPage)(
+            Dim page As VelratoWorkspaceMovementPage = Await SilaWorkspaceAnalyticsExecutionGate.RunAsync(Of VelratoWorkspaceMovementPage)(
                 SchedulerModuleKey,
                 Function(gateToken) _pagedProvider.LoadMovementPageAsync(context, gateToken),
                 token,
@@ -682,12 +682,12 @@ Public Class FrmWorkspaceForeignCurrency
 
     Private Async Function RefreshMovementAsync(Optional ByVal pageIndex As Integer = 0) As Task
         If Not _canViewDashboard OrElse ModuleDefinition Is Nothing OrElse moduleDashboard Is Nothing OrElse IsDisposed OrElse Disposing OrElse Not IndicatorsViewReady() Then Return
-        Dim context As SilaWorkspaceModuleDashboardContext = moduleDashboard.CreateContext(ModuleDefinition)
+        Dim context As VelratoWorkspaceModuleDashboardContext = moduleDashboard.CreateContext(ModuleDefinition)
         ApplyScopeToContext(context)
         ' Index 0 keeps the page held by the dashboard context; only a positive index overrides
         ' it.
         If pageIndex > 0 Then context.PageIndex = pageIndex
-        Dim page As SilaWorkspaceMovementPage = Await PrepareCurrencyMovementAsync(context, CancellationToken.None)
+        Dim page As VelratoWorkspaceMovementPage = Await PrepareCurrencyMovementAsync(context, CancellationToken.None)
         If page IsNot Nothing AndAlso Not IsDisposed AndAlso Not Disposing AndAlso MatchesCurrentDateSelection(context) Then
             moduleDashboard.BindMovementPage(page)
         End If
@@ -711,7 +711,7 @@ Public Class FrmWorkspaceForeignCurrency
                 RetryStaleReferenceLoad()
                 Return
             End If
-            Dim displayModule As SilaWorkspaceModuleDefinition = BuildDisplayModule(sheetsTask.Result, namesTask.Result)
+            Dim displayModule As VelratoWorkspaceModuleDefinition = BuildDisplayModule(sheetsTask.Result, namesTask.Result)
             If Not _dynamicRibbonManager.CommitUpdate(loadVersion, workspaceRibbonSurface.WorkspaceRibbonControl, Sub() BindDisplayedModule(displayModule)) Then
                 RetryStaleReferenceLoad()
                 Return
@@ -721,7 +721,7 @@ Public Class FrmWorkspaceForeignCurrency
             _referenceLoadGate.MarkCompleted()
             myWork.ClearNotice()
             If _shell.IsIndicatorsVisibleView Then ScheduleIdleAutoLoad()
-            Dim pendingSelection As SilaWorkspaceDateRangeSelection = Nothing
+            Dim pendingSelection As VelratoWorkspaceDateRangeSelection = Nothing
             Dim resetPage As Boolean
             ' Returns True when a dashboard request was queued while not ready. Only the latest
             ' queued selection and reset flag are kept.
@@ -772,15 +772,15 @@ Public Class FrmWorkspaceForeignCurrency
     End Function
 
     Private Async Function PrepareAutoSummaryAsync(ByVal externalToken As CancellationToken) As Task(Of AutoSummaryPayload)
-        Dim context As SilaWorkspaceModuleDashboardContext = moduleDashboard.CreateContext(ModuleDefinition)
+        Dim context As VelratoWorkspaceModuleDashboardContext = moduleDashboard.CreateContext(ModuleDefinition)
         ApplyScopeToContext(context)
         Dim snapshot As SilaWorkspaceModuleDashboardSnapshot = Await PrepareCurrencySnapshotAsync(context, externalToken)
         If snapshot Is Nothing Then Return Nothing
         Return New AutoSummaryPayload() With {.Snapshot = snapshot, .Context = context}
     End Function
 
-    Private Async Function PrepareAutoMovementAsync(ByVal token As CancellationToken) As Task(Of SilaWorkspaceMovementPage)
-        Dim context As SilaWorkspaceModuleDashboardContext = moduleDashboard.CreateContext(ModuleDefinition)
+    Private Async Function PrepareAutoMovementAsync(ByVal token As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
+        Dim context As VelratoWorkspaceModuleDashboardContext = moduleDashboard.CreateContext(ModuleDefinition)
         ApplyScopeToContext(context)
         ' The automatic movement stage always requests page 1. CanCommitAutoReveal still checks
         ' the dashboard page against the summary context's page.

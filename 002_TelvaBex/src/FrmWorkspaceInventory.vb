@@ -13,23 +13,23 @@ Imports DevExpress.XtraEditors
 ''' </summary>
 Public Class FrmWorkspaceInventory
     Inherits XtraForm
-    Implements IVelratoWorkspaceModuleRoot, IVelratoWorkspaceRefreshableModule, IVelratoWorkspaceActivatableModule,
-               IVelratoWorkspaceModuleLifecycle, IVelratoWorkspacePersistentViewModule
+    Implements ISilaWorkspaceModuleRoot, ISilaWorkspaceRefreshableModule, ISilaWorkspaceActivatableModule,
+               ISilaWorkspaceModuleLifecycle, ISilaWorkspacePersistentViewModule
 
 #Region "Fields"
 
-    Private _ordersProvider As VelratoOrderWorkflowDashboardProvider
+    Private _ordersProvider As SilaOrderWorkflowDashboardProvider
     Private _ordersModule As VelratoWorkspaceModuleDefinition
     Private _ordersLoaded As Boolean
     Private _ordersVersion As Integer
     Private _ordersCancellation As CancellationTokenSource
     Private _ordersTabShown As Boolean
-    Private _ordersSnapshot As VelratoWorkspaceModuleDashboardSnapshot
+    Private _ordersSnapshot As SilaWorkspaceModuleDashboardSnapshot
     ''' <summary>
     ''' Created lazily the first time the orders tab is activated.
     ''' </summary>
     Private WithEvents ordersDashboard As UcWorkspaceModuleDashboard
-    Private _myWorkLoads As VelratoWorkspaceMyWorkLoadCoordinator
+    Private _myWorkLoads As SilaWorkspaceMyWorkLoadCoordinator
 
     ''' <summary>
     ''' The shell owns tab switching and raises the *Activated events that start the lazy views.
@@ -41,8 +41,8 @@ Public Class FrmWorkspaceInventory
     ''' </summary>
     Private WithEvents dashboard As UcWorkspaceInventoryDashboard
 
-    Public Property ModuleDefinition As VelratoWorkspaceModuleDefinition Implements IVelratoWorkspaceModuleRoot.ModuleDefinition
-    Public Property WorkspaceRibbonCommands As List(Of VelratoWorkspaceRibbonCommand)
+    Public Property ModuleDefinition As VelratoWorkspaceModuleDefinition Implements ISilaWorkspaceModuleRoot.ModuleDefinition
+    Public Property WorkspaceRibbonCommands As List(Of SilaWorkspaceRibbonCommand)
     Public Property CanViewAmounts As Boolean = True
 
     Public Event DocumentRequested(ownerForm As Form, documentType As Integer, formTitle As String, selectedRecordID As Long, selectedSheetID As Integer)
@@ -58,10 +58,10 @@ Public Class FrmWorkspaceInventory
     Private _movementCancellation As CancellationTokenSource
     Private ReadOnly _deferredLoadCoordinator As New VelratoWorkspaceDeferredLoadCoordinator()
     Private ReadOnly _referenceLoadGate As New VelratoWorkspaceReferenceLoadGate()
-    Private ReadOnly _dynamicRibbonManager As New VelratoWorkspaceDynamicRibbonManager()
+    Private ReadOnly _dynamicRibbonManager As New SilaWorkspaceDynamicRibbonManager()
     Private _closing As Boolean
-    Private ReadOnly _autoLoadEligibility As New VelratoWorkspaceAutoLoadEligibility()
-    Private ReadOnly _autoReveal As New VelratoWorkspaceAutoRevealSequence(Of AutoSnapshotPayload, VelratoWorkspaceMovementPage) With {
+    Private ReadOnly _autoLoadEligibility As New SilaWorkspaceAutoLoadEligibility()
+    Private ReadOnly _autoReveal As New SilaWorkspaceAutoRevealSequence(Of AutoSnapshotPayload, VelratoWorkspaceMovementPage) With {
         .PrepareAnalyticsAsync = AddressOf PrepareAutoSnapshotAsync,
         .PrepareMovementAsync = AddressOf PrepareAutoMovementAsync,
         .CanCommit = AddressOf CanCommitAutoReveal,
@@ -109,7 +109,7 @@ Public Class FrmWorkspaceInventory
         ' The provider and module definition are created once. Hiding the tab later keeps them, so
         ' showing it again reuses the same provider.
         If visible AndAlso _ordersProvider Is Nothing Then
-            _ordersProvider = New VelratoOrderWorkflowDashboardProvider(VelratoOrderWorkflowDashboardMode.Inventory)
+            _ordersProvider = New SilaOrderWorkflowDashboardProvider(VelratoOrderWorkflowDashboardMode.Inventory)
             _ordersModule = New VelratoWorkspaceModuleDefinition() With {
                 .Key = If(ModuleDefinition Is Nothing, "Inventory", ModuleDefinition.Key) & ".Orders",
                 .Caption = "أوامر الانتظار",
@@ -192,11 +192,11 @@ Public Class FrmWorkspaceInventory
 
     End Sub
 
-    Private ReadOnly Property MyWorkLoads As VelratoWorkspaceMyWorkLoadCoordinator
+    Private ReadOnly Property MyWorkLoads As SilaWorkspaceMyWorkLoadCoordinator
         Get
             ' The coordinator is created on first use, after InitializeComponent has created
             ' myWork.
-            If _myWorkLoads Is Nothing Then _myWorkLoads = New VelratoWorkspaceMyWorkLoadCoordinator(myWork)
+            If _myWorkLoads Is Nothing Then _myWorkLoads = New SilaWorkspaceMyWorkLoadCoordinator(myWork)
             Return _myWorkLoads
         End Get
     End Property
@@ -275,7 +275,7 @@ Public Class FrmWorkspaceInventory
         If _closing OrElse IsDisposed OrElse Disposing Then Return
         ' The key must match the "barInventorySheet" + SheetID format used in
         ' BuildDocumentButtons.
-        Dim item As BarButtonItem = VelratoWorkspaceDynamicRibbonManager.FindGeneratedItemByKey(_generatedSheetItems, "barInventorySheet" & sheetId.ToString(CultureInfo.InvariantCulture))
+        Dim item As BarButtonItem = SilaWorkspaceDynamicRibbonManager.FindGeneratedItemByKey(_generatedSheetItems, "barInventorySheet" & sheetId.ToString(CultureInfo.InvariantCulture))
         ' Disabled or hidden books cannot be opened from My work either.
         If item Is Nothing OrElse Not item.Enabled OrElse item.Visibility = BarItemVisibility.Never Then Return
         ExecuteDocumentCommand(TryCast(item.Tag, InventoryDocumentCommand))
@@ -435,7 +435,7 @@ Public Class FrmWorkspaceInventory
             ' Only receipt and issue rows get book buttons. A row is also skipped when no
             ' workspace command for its type exists or that command is hidden.
             If Not SheetMovementTypes.Contains(docType) Then Continue For
-            Dim command As VelratoWorkspaceRibbonCommand = GetWorkspaceCommand(docType)
+            Dim command As SilaWorkspaceRibbonCommand = GetWorkspaceCommand(docType)
             If command Is Nothing OrElse Not command.Visible Then Continue For
 
             Dim sheetId As Integer = CInt(OBJ.ToDec(row("SheetID"), Nothing))
@@ -444,7 +444,7 @@ Public Class FrmWorkspaceInventory
 
             Dim itemName As String = "barInventorySheet" + sheetId.ToString(CultureInfo.InvariantCulture)
             activeKeys.Add(itemName)
-            Dim item As BarButtonItem = VelratoWorkspaceDynamicRibbonManager.FindGeneratedItemByKey(_generatedSheetItems, itemName)
+            Dim item As BarButtonItem = SilaWorkspaceDynamicRibbonManager.FindGeneratedItemByKey(_generatedSheetItems, itemName)
             ' Items are reused by key, so reloading does not duplicate buttons. A new Id is taken
             ' above MaxItemId, and MaxItemId is raised past it. For example, MaxItemId 2 gives Id
             ' 3 and a new MaxItemId of 4.
@@ -470,12 +470,12 @@ Public Class FrmWorkspaceInventory
             VelratoWorkspaceRibbonReducePolicy.ApplyItemIcon(item, command.SvgImage, command.RasterImage, ModuleDefinition?.SvgImage, ModuleDefinition?.RasterImage)
             ' An empty size lets the ribbon choose the icon size for the item's current style.
             item.ImageOptions.SvgImageSize = Size.Empty
-            VelratoWorkspaceDynamicRibbonManager.MoveItemLink(groups, GetMovementGroup(docType), item)
+            SilaWorkspaceDynamicRibbonManager.MoveItemLink(groups, GetMovementGroup(docType), item)
         Next
 
         ' Sheet buttons whose key was not seen in this load are removed, and their click handler
         ' is detached.
-        VelratoWorkspaceDynamicRibbonManager.RemoveStaleItems(ribbonInventory, _generatedSheetItems, activeKeys, groups, AddressOf DetachGeneratedSheetButton)
+        SilaWorkspaceDynamicRibbonManager.RemoveStaleItems(ribbonInventory, _generatedSheetItems, activeKeys, groups, AddressOf DetachGeneratedSheetButton)
         ' Catalog fallback buttons are hidden for types that now have at least one book button.
         UpdateMaterialMovementFallbackVisibility(documentTypesWithSheets)
         UpdateSingleSurfaceVisibility()
@@ -550,9 +550,9 @@ Public Class FrmWorkspaceInventory
 
     Private Sub ApplyPageIcons()
 
-        ApplyPageIcon(pageInventoryManagement, VelratoWorkspaceDynamicRibbonManager.GetGroups(pageInventoryManagement))
-        ApplyPageIcon(pageMaterialReceipt, VelratoWorkspaceDynamicRibbonManager.GetGroups(pageMaterialReceipt))
-        ApplyPageIcon(pageMaterialIssue, VelratoWorkspaceDynamicRibbonManager.GetGroups(pageMaterialIssue))
+        ApplyPageIcon(pageInventoryManagement, SilaWorkspaceDynamicRibbonManager.GetGroups(pageInventoryManagement))
+        ApplyPageIcon(pageMaterialReceipt, SilaWorkspaceDynamicRibbonManager.GetGroups(pageMaterialReceipt))
+        ApplyPageIcon(pageMaterialIssue, SilaWorkspaceDynamicRibbonManager.GetGroups(pageMaterialIssue))
 
     End Sub
 
@@ -703,7 +703,7 @@ Public Class FrmWorkspaceInventory
 
     End Sub
 
-    Private Function GetWorkspaceCommand(documentType As Integer) As VelratoWorkspaceRibbonCommand
+    Private Function GetWorkspaceCommand(documentType As Integer) As SilaWorkspaceRibbonCommand
 
         Return If(WorkspaceRibbonCommands Is Nothing, Nothing, WorkspaceRibbonCommands.FirstOrDefault(Function(command) command IsNot Nothing AndAlso command.DocumentType = documentType))
 
@@ -734,7 +734,7 @@ Public Class FrmWorkspaceInventory
     Private Sub ExecuteDocumentCommand(command As InventoryDocumentCommand)
 
         If command Is Nothing Then Return
-        Dim authorization As VelratoWorkspaceAuthorizationSnapshot = RefreshAuthorization()
+        Dim authorization As SilaWorkspaceAuthorizationSnapshot = RefreshAuthorization()
         ' Authorization is refreshed on every click. A book that has been withdrawn since the
         ' ribbon was built is silently ignored.
         If authorization Is Nothing OrElse Not authorization.IsSheetAllowed(command.SheetID) Then Return
@@ -788,7 +788,7 @@ Public Class FrmWorkspaceInventory
 
     End Sub
 
-    Public Sub ActivateWorkspaceView() Implements IVelratoWorkspaceActivatableModule.ActivateWorkspaceView
+    Public Sub ActivateWorkspaceView() Implements ISilaWorkspaceActivatableModule.ActivateWorkspaceView
 
         If IsDisposed OrElse Disposing Then Return
 
@@ -802,7 +802,7 @@ Public Class FrmWorkspaceInventory
 
     End Sub
 
-    Private Sub IVelratoWorkspaceModuleLifecycle_Activate() Implements IVelratoWorkspaceModuleLifecycle.Activate
+    Private Sub IVelratoWorkspaceModuleLifecycle_Activate() Implements ISilaWorkspaceModuleLifecycle.Activate
 
         VelratoWorkspaceActiveLoadScheduler.ActivateModule(SchedulerModuleKey)
         ActivateWorkspaceView()
@@ -810,7 +810,7 @@ Public Class FrmWorkspaceInventory
 
     End Sub
 
-    Private Sub IVelratoWorkspaceModuleLifecycle_Deactivate() Implements IVelratoWorkspaceModuleLifecycle.Deactivate
+    Private Sub IVelratoWorkspaceModuleLifecycle_Deactivate() Implements ISilaWorkspaceModuleLifecycle.Deactivate
 
         ' Deactivation cancels idle, dashboard and My work loads, then releases the module in the
         ' scheduler.
@@ -846,7 +846,7 @@ Public Class FrmWorkspaceInventory
             .CanExecute = Function() _autoLoadEligibility.CanStartAutomaticLoad() AndAlso CanContinueIdleAutoLoad(),
             .CanContinue = AddressOf CanContinueIdleAutoLoad,
             .ContextKeyFactory = Function()
-                Dim context As VelratoInventoryWorkspaceContext = CreateAuthorizedInventoryContext()
+                Dim context As SilaInventoryWorkspaceContext = CreateAuthorizedInventoryContext()
                 Return VelratoWorkspaceAnalyticsSnapshotCache.BuildKey(SchedulerModuleKey, "idle-auto", context)
             End Function,
             .OnStarting = Sub() _autoLoadEligibility.RecordAutomaticLoadStarting(),
@@ -900,7 +900,7 @@ Public Class FrmWorkspaceInventory
 
     End Sub
 
-    Private Sub LifecycleCancelPendingLoads() Implements IVelratoWorkspaceModuleLifecycle.CancelPendingLoads
+    Private Sub LifecycleCancelPendingLoads() Implements ISilaWorkspaceModuleLifecycle.CancelPendingLoads
 
         ' Bumping the version stops any RefreshAllAsync or reload chain before its movement stage.
         ' The two Cancel calls below stop the requests already running.
@@ -915,13 +915,13 @@ Public Class FrmWorkspaceInventory
 
     End Sub
 
-    Private ReadOnly Property IVelratoWorkspaceModuleLifecycle_CanEvict() As Boolean Implements IVelratoWorkspaceModuleLifecycle.CanEvict
+    Private ReadOnly Property IVelratoWorkspaceModuleLifecycle_CanEvict() As Boolean Implements ISilaWorkspaceModuleLifecycle.CanEvict
         Get
             Return Not IsDisposed AndAlso Not Disposing
         End Get
     End Property
 
-    Private ReadOnly Property IVelratoWorkspacePersistentViewModule_HasPersistentView() As Boolean Implements IVelratoWorkspacePersistentViewModule.HasPersistentView
+    Private ReadOnly Property IVelratoWorkspacePersistentViewModule_HasPersistentView() As Boolean Implements ISilaWorkspacePersistentViewModule.HasPersistentView
         Get
             Return myWork IsNot Nothing AndAlso Not myWork.IsDisposed
         End Get
@@ -957,7 +957,7 @@ Public Class FrmWorkspaceInventory
 
     End Function
 
-    Private Function MatchesCurrentDateSelection(context As VelratoInventoryWorkspaceContext) As Boolean
+    Private Function MatchesCurrentDateSelection(context As SilaInventoryWorkspaceContext) As Boolean
 
         If context Is Nothing OrElse dashboard Is Nothing Then Return False
         Dim selection As VelratoWorkspaceDateRangeSelection = dashboard.CurrentDateRangeSelection
@@ -1029,7 +1029,7 @@ Public Class FrmWorkspaceInventory
             _configuredCanViewAmounts = CanViewAmounts
         End If
 
-        Dim authorization As VelratoWorkspaceAuthorizationSnapshot = RefreshAuthorization()
+        Dim authorization As SilaWorkspaceAuthorizationSnapshot = RefreshAuthorization()
         _canViewDashboard = authorization IsNot Nothing AndAlso authorization.CanViewDashboard
         CanViewAmounts = _configuredCanViewAmounts AndAlso authorization IsNot Nothing AndAlso authorization.CanViewAmounts
 
@@ -1061,21 +1061,21 @@ Public Class FrmWorkspaceInventory
 
     End Sub
 
-    Private Function RefreshAuthorization() As VelratoWorkspaceAuthorizationSnapshot
+    Private Function RefreshAuthorization() As SilaWorkspaceAuthorizationSnapshot
 
-        Dim authorization As VelratoWorkspaceAuthorizationSnapshot = If(ModuleDefinition Is Nothing, Nothing, ModuleDefinition.Authorization)
+        Dim authorization As SilaWorkspaceAuthorizationSnapshot = If(ModuleDefinition Is Nothing, Nothing, ModuleDefinition.Authorization)
         If authorization IsNot Nothing Then authorization = authorization.Refresh()
         Return authorization
 
     End Function
 
-    Private Function CreateAuthorizedInventoryContext(Optional pageIndex As Integer = -1) As VelratoInventoryWorkspaceContext
+    Private Function CreateAuthorizedInventoryContext(Optional pageIndex As Integer = -1) As SilaInventoryWorkspaceContext
 
         If dashboard Is Nothing Then
             Throw New InvalidOperationException("لم تجهز لوحة المؤشرات بعد.")
         End If
 
-        Dim context As VelratoInventoryWorkspaceContext = dashboard.CreateContext(pageIndex, Nothing)
+        Dim context As SilaInventoryWorkspaceContext = dashboard.CreateContext(pageIndex, Nothing)
         context.CanViewAmounts = CanViewAmounts
         context.ActiveDocumentType = _activeDocumentType
         If ModuleDefinition IsNot Nothing AndAlso ModuleDefinition.Authorization IsNot Nothing Then context.DataScope = ModuleDefinition.Authorization.Scope
@@ -1137,7 +1137,7 @@ Public Class FrmWorkspaceInventory
         CancelMyWorkLoad()
         CancelOrdersLoad()
         ' Passing an empty key set removes every generated sheet button and detaches its handler.
-        VelratoWorkspaceDynamicRibbonManager.RemoveStaleItems(
+        SilaWorkspaceDynamicRibbonManager.RemoveStaleItems(
             ribbonInventory,
             _generatedSheetItems,
             New HashSet(Of String)(StringComparer.OrdinalIgnoreCase),
@@ -1215,7 +1215,7 @@ Public Class FrmWorkspaceInventory
         view.SetLoading(True)
         view.ClearError()
         Try
-            Dim snapshot As VelratoWorkspaceModuleDashboardSnapshot = Await _ordersProvider.LoadAsync(context, token)
+            Dim snapshot As SilaWorkspaceModuleDashboardSnapshot = Await _ordersProvider.LoadAsync(context, token)
             If IsDisposed OrElse Disposing OrElse version <> _ordersVersion Then Return
             view.BindSnapshot(snapshot)
             _ordersLoaded = True
@@ -1313,7 +1313,7 @@ Public Class FrmWorkspaceInventory
 
     End Sub
 
-    Public Async Sub RefreshWorkspaceData() Implements IVelratoWorkspaceRefreshableModule.RefreshWorkspaceData
+    Public Async Sub RefreshWorkspaceData() Implements ISilaWorkspaceRefreshableModule.RefreshWorkspaceData
 
         BeginMyWorkLoad()
         ' My work is always refreshed. The indicators reload only when that tab is showing and the
@@ -1346,7 +1346,7 @@ Public Class FrmWorkspaceInventory
 
         ' Auto loads always fetch page 1. CanCommitAutoReveal rejects the result if the dashboard
         ' has moved to another page by then.
-        Dim context As VelratoInventoryWorkspaceContext = CreateAuthorizedInventoryContext(1)
+        Dim context As SilaInventoryWorkspaceContext = CreateAuthorizedInventoryContext(1)
         Dim snapshot As VelratoInventoryWorkspaceSnapshot = Await PrepareSnapshotAsync(context, token)
         If snapshot Is Nothing Then Return Nothing
         Return New AutoSnapshotPayload() With {.Snapshot = snapshot, .Context = context}
@@ -1378,7 +1378,7 @@ Public Class FrmWorkspaceInventory
     Private Async Function RefreshSnapshotAsync() As Task
 
         If Not IndicatorsViewReady() Then Return
-        Dim context As VelratoInventoryWorkspaceContext = CreateAuthorizedInventoryContext(1)
+        Dim context As SilaInventoryWorkspaceContext = CreateAuthorizedInventoryContext(1)
         ' Explicit refreshes pass no caller token. They are still cancelled by the lifetime token
         ' and by the next request of the same kind.
         Dim snapshot As VelratoInventoryWorkspaceSnapshot = Await PrepareSnapshotAsync(context, CancellationToken.None)
@@ -1388,7 +1388,7 @@ Public Class FrmWorkspaceInventory
 
     End Function
 
-    Private Async Function PrepareSnapshotAsync(context As VelratoInventoryWorkspaceContext, externalToken As CancellationToken) As Task(Of VelratoInventoryWorkspaceSnapshot)
+    Private Async Function PrepareSnapshotAsync(context As SilaInventoryWorkspaceContext, externalToken As CancellationToken) As Task(Of VelratoInventoryWorkspaceSnapshot)
 
         If Not _canViewDashboard OrElse dashboard Is Nothing Then Return Nothing
         ' Only one snapshot load is kept alive. Starting a new one cancels the previous one, and
@@ -1430,7 +1430,7 @@ Public Class FrmWorkspaceInventory
     Private Async Function RefreshMovementAsync(pageIndex As Integer) As Task
 
         If Not IndicatorsViewReady() Then Return
-        Dim context As VelratoInventoryWorkspaceContext = CreateAuthorizedInventoryContext(pageIndex)
+        Dim context As SilaInventoryWorkspaceContext = CreateAuthorizedInventoryContext(pageIndex)
         Dim page As VelratoWorkspaceMovementPage = Await PrepareMovementAsync(context, CancellationToken.None)
         If page IsNot Nothing AndAlso Not IsDisposed AndAlso Not Disposing AndAlso MatchesCurrentDateSelection(context) Then
             dashboard.ApplyMovementPage(page)
@@ -1438,7 +1438,7 @@ Public Class FrmWorkspaceInventory
 
     End Function
 
-    Private Async Function PrepareMovementAsync(context As VelratoInventoryWorkspaceContext, token As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
+    Private Async Function PrepareMovementAsync(context As SilaInventoryWorkspaceContext, token As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
 
         If Not _canViewDashboard OrElse dashboard Is Nothing Then Return Nothing
         ' This follows the same single-flight rule as PrepareSnapshotAsync, with its own token
@@ -1545,7 +1545,7 @@ Public Class FrmWorkspaceInventory
     ''' </summary>
     Private NotInheritable Class AutoSnapshotPayload
         Public Property Snapshot As VelratoInventoryWorkspaceSnapshot
-        Public Property Context As VelratoInventoryWorkspaceContext
+        Public Property Context As SilaInventoryWorkspaceContext
     End Class
 
 #End Region

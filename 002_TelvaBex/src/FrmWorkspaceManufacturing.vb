@@ -12,12 +12,12 @@ Partial Public Class FrmWorkspaceManufacturing
     Public Shared ReadOnly OwnedDocumentTypes As Integer() = New Integer() {14}
 
     Private Const MyWorkNothingAllowedText As String = "لا توجد عمليات تصنيع أو حركة مواد مسموحة لهذا المستخدم."
-    Private WithEvents _shell As New SilaWorkspaceModuleShell()
+    Private WithEvents _shell As New VelratoWorkspaceModuleShell()
     Private _myWorkLoads As SilaWorkspaceMyWorkLoadCoordinator
     Private _myWorkNothingAllowedShown As Boolean
 
     Public Property WorkspaceRibbonCommands As List(Of SilaWorkspaceRibbonCommand)
-    Public Property ModuleDefinition As SilaWorkspaceModuleDefinition Implements ISilaWorkspaceModuleRoot.ModuleDefinition
+    Public Property ModuleDefinition As VelratoWorkspaceModuleDefinition Implements ISilaWorkspaceModuleRoot.ModuleDefinition
     Public Property CanViewAmounts As Boolean = True
 
     Private ReadOnly _generatedSheetButtons As New List(Of BarButtonItem)
@@ -26,7 +26,7 @@ Partial Public Class FrmWorkspaceManufacturing
     Private ReadOnly _generatedCommandGroupKeys As New Dictionary(Of String, RibbonPageGroup)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly _documentCaptions As New Dictionary(Of Integer, String)
     Private _dashboardProvider As ISilaWorkspaceDashboardProvider
-    Private _profile As SilaWorkspaceInvoiceProfile
+    Private _profile As VelratoWorkspaceInvoiceProfile
     Private _lifetimeCancellation As New CancellationTokenSource()
     Private _analyticsCancellation As CancellationTokenSource
     Private _movementCancellation As CancellationTokenSource
@@ -40,12 +40,12 @@ Partial Public Class FrmWorkspaceManufacturing
     Private _activeDocumentType As Integer = 14
     Private _lastMaterialDocumentType As Integer = 15
     Private _workspaceReady As Boolean
-    Private ReadOnly _deferredLoadCoordinator As New SilaWorkspaceDeferredLoadCoordinator()
-    Private ReadOnly _referenceLoadGate As New SilaWorkspaceReferenceLoadGate()
+    Private ReadOnly _deferredLoadCoordinator As New VelratoWorkspaceDeferredLoadCoordinator()
+    Private ReadOnly _referenceLoadGate As New VelratoWorkspaceReferenceLoadGate()
     Private ReadOnly _dynamicRibbonManager As New SilaWorkspaceDynamicRibbonManager()
     Private _closing As Boolean
     Private ReadOnly _autoLoadEligibility As New SilaWorkspaceAutoLoadEligibility()
-    Private ReadOnly _autoReveal As New SilaWorkspaceAutoRevealSequence(Of AutoAnalyticsPayload, SilaWorkspaceMovementPage) With {
+    Private ReadOnly _autoReveal As New SilaWorkspaceAutoRevealSequence(Of AutoAnalyticsPayload, VelratoWorkspaceMovementPage) With {
             .PrepareAnalyticsAsync = AddressOf PrepareAutoAnalyticsAsync,
             .PrepareMovementAsync = AddressOf PrepareAutoMovementAsync,
             .CanCommit = AddressOf CanCommitAutoReveal,
@@ -58,7 +58,7 @@ Partial Public Class FrmWorkspaceManufacturing
     ''' with the current date selection and page.
     ''' </summary>
     Private NotInheritable Class AutoAnalyticsPayload
-        Public Property Snapshot As SilaWorkspaceDashboardSnapshot
+        Public Property Snapshot As VelratoWorkspaceDashboardSnapshot
         Public Property Context As SilaWorkspaceDashboardContext
     End Class
 
@@ -211,12 +211,12 @@ Partial Public Class FrmWorkspaceManufacturing
 
 #Region "Events"
     Public Event DocumentRequested(ownerForm As Form, documentType As Integer, title As String, selectedID As Long, sheetID As Integer)
-    Public Event CommandRequested(ownerForm As Form, command As SilaWorkspaceCommandDefinition)
+    Public Event CommandRequested(ownerForm As Form, command As VelratoWorkspaceCommandDefinition)
 #End Region
 
 #Region "Workspace Detailed Layout"
     Private Sub FrmWorkspaceManufacturing_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        _profile = SilaWorkspaceInvoiceProfile.CreateManufacturing()
+        _profile = VelratoWorkspaceInvoiceProfile.CreateManufacturing()
 
         Dim owner As FrmMain = TryCast(Me.Owner, FrmMain)
         If ModuleDefinition Is Nothing AndAlso owner IsNot Nothing Then _
@@ -230,7 +230,7 @@ Partial Public Class FrmWorkspaceManufacturing
         ' before the dashboard is initialised with it.
         ApplyWorkspaceAuthorization()
 
-        dashboard.InitializeDashboard(SilaWorkspaceDashboardMode.Manufacturing, CanViewAmounts)
+        dashboard.InitializeDashboard(VelratoWorkspaceDashboardMode.Manufacturing, CanViewAmounts)
         ApplyDashboardAccessState()
         BuildCatalogCommands()
         ApplyPageVisibility()
@@ -297,7 +297,7 @@ Partial Public Class FrmWorkspaceManufacturing
 
     Private Sub SetDocumentFallbackVisibility(ByVal documentType As Integer, ByVal visible As Boolean)
         For Each barItem In _generatedCommandButtons
-            Dim command = TryCast(barItem.Tag, SilaWorkspaceCommandDefinition)
+            Dim command = TryCast(barItem.Tag, VelratoWorkspaceCommandDefinition)
             If command IsNot Nothing AndAlso GetManufacturingDocumentType(command) = documentType Then _
                 barItem.Visibility = If(visible, BarItemVisibility.Always, BarItemVisibility.Never)
         Next
@@ -388,7 +388,7 @@ Partial Public Class FrmWorkspaceManufacturing
             ' Only allowed commands with a source item are kept, and the two foreign order
             ' commands are excluded. Fixed manufacturing commands sort ahead of the rest, then
             ' ItemOrder decides.
-            Dim commands As List(Of SilaWorkspaceCommandDefinition) = groupDefinition.Commands.
+            Dim commands As List(Of VelratoWorkspaceCommandDefinition) = groupDefinition.Commands.
                 Where(Function(command) command IsNot Nothing AndAlso command.Allowed AndAlso
                                         command.SourceItem IsNot Nothing AndAlso
                                         Not IsForeignOrderCommand(command.SourceItem.Name)).
@@ -457,7 +457,7 @@ Partial Public Class FrmWorkspaceManufacturing
 
     Private Function FindGeneratedCommandButton(ByVal sourceName As String) As BarButtonItem
         For Each item In _generatedCommandButtons
-            Dim command = TryCast(item.Tag, SilaWorkspaceCommandDefinition)
+            Dim command = TryCast(item.Tag, VelratoWorkspaceCommandDefinition)
             If command IsNot Nothing AndAlso command.SourceItem IsNot Nothing AndAlso
                String.Equals(command.SourceItem.Name, sourceName, StringComparison.OrdinalIgnoreCase) Then Return item
         Next
@@ -477,7 +477,7 @@ Partial Public Class FrmWorkspaceManufacturing
         ' Iterates backwards because RemoveAt shifts the later indexes.
         For index As Integer = _generatedCommandButtons.Count - 1 To 0 Step -1
             Dim item = _generatedCommandButtons(index)
-            Dim command = TryCast(item.Tag, SilaWorkspaceCommandDefinition)
+            Dim command = TryCast(item.Tag, VelratoWorkspaceCommandDefinition)
             Dim sourceName = If(command Is Nothing OrElse command.SourceItem Is Nothing, String.Empty, command.SourceItem.Name)
             If activeSourceNames.Contains(sourceName) Then Continue For
             RemoveHandler item.ItemClick, AddressOf CatalogCommand_ItemClick
@@ -496,7 +496,7 @@ Partial Public Class FrmWorkspaceManufacturing
     ''' Returns 0 when the command is not for an owned document type. No owned type is 0, so those
     ''' commands never count as fallbacks.
     ''' </summary>
-    Private Shared Function GetManufacturingDocumentType(ByVal command As SilaWorkspaceCommandDefinition) As Integer
+    Private Shared Function GetManufacturingDocumentType(ByVal command As VelratoWorkspaceCommandDefinition) As Integer
         Dim documents = OwnedDocumentTypes
         If command Is Nothing Then Return 0
         If command.DocumentInfo IsNot Nothing AndAlso
@@ -510,8 +510,8 @@ Partial Public Class FrmWorkspaceManufacturing
         Return 0
     End Function
 
-    Private Function ResolveCommandGroup(ByVal sourceGroup As SilaWorkspaceCommandGroupDefinition,
-                                         ByVal commands As IList(Of SilaWorkspaceCommandDefinition)) As RibbonPageGroup
+    Private Function ResolveCommandGroup(ByVal sourceGroup As VelratoWorkspaceCommandGroupDefinition,
+                                         ByVal commands As IList(Of VelratoWorkspaceCommandDefinition)) As RibbonPageGroup
         ' Three known source groups map to fixed designer groups. The work-order group goes to
         ' reports only when all of its commands are report commands. ResolveCommandGroupForCommand
         ' then places each command individually.
@@ -545,8 +545,8 @@ Partial Public Class FrmWorkspaceManufacturing
         Return group
     End Function
 
-    Private Function ResolveCommandGroupForCommand(ByVal sourceGroup As SilaWorkspaceCommandGroupDefinition,
-                                                    ByVal command As SilaWorkspaceCommandDefinition,
+    Private Function ResolveCommandGroupForCommand(ByVal sourceGroup As VelratoWorkspaceCommandGroupDefinition,
+                                                    ByVal command As VelratoWorkspaceCommandDefinition,
                                                     ByVal defaultGroup As RibbonPageGroup) As RibbonPageGroup
         If sourceGroup Is Nothing OrElse command Is Nothing OrElse command.SourceItem Is Nothing Then Return defaultGroup
 
@@ -563,7 +563,7 @@ Partial Public Class FrmWorkspaceManufacturing
         End Select
     End Function
 
-    Private Function InferCommandPage(ByVal commands As IEnumerable(Of SilaWorkspaceCommandDefinition)) As RibbonPage
+    Private Function InferCommandPage(ByVal commands As IEnumerable(Of VelratoWorkspaceCommandDefinition)) As RibbonPage
         For Each command In commands
             If command Is Nothing OrElse command.SourceItem Is Nothing Then Continue For
             Dim sourceName = command.SourceItem.Name
@@ -576,7 +576,7 @@ Partial Public Class FrmWorkspaceManufacturing
         Return pageManufacturing
     End Function
 
-    Private Shared Function IsOwnedBookCommand(ByVal command As SilaWorkspaceCommandDefinition) As Boolean
+    Private Shared Function IsOwnedBookCommand(ByVal command As VelratoWorkspaceCommandDefinition) As Boolean
         Dim documents = OwnedDocumentTypes
         If command Is Nothing Then Return False
         If command.DocumentInfo IsNot Nothing AndAlso
@@ -654,7 +654,7 @@ Partial Public Class FrmWorkspaceManufacturing
     End Sub
 
     Private Sub CatalogCommand_ItemClick(sender As Object, e As ItemClickEventArgs)
-        Dim command = TryCast(e.Item.Tag, SilaWorkspaceCommandDefinition)
+        Dim command = TryCast(e.Item.Tag, VelratoWorkspaceCommandDefinition)
         If command Is Nothing OrElse Not command.Allowed OrElse Not command.Enabled Then Return
         Dim owner As FrmMain = TryCast(Me.Owner, FrmMain)
         If owner IsNot Nothing Then
@@ -773,7 +773,7 @@ Partial Public Class FrmWorkspaceManufacturing
         Return True
     End Function
 
-    Private Sub CommitAutoReveal(ByVal payload As AutoAnalyticsPayload, ByVal page As SilaWorkspaceMovementPage)
+    Private Sub CommitAutoReveal(ByVal payload As AutoAnalyticsPayload, ByVal page As VelratoWorkspaceMovementPage)
         ' Analytics and movement are bound inside one suspended layout, so the dashboard is
         ' redrawn once with both parts.
         dashboard.SuspendLayout()
@@ -1154,7 +1154,7 @@ Partial Public Class FrmWorkspaceManufacturing
             BeginMyWorkLoad()
             If _shell.IsIndicatorsVisibleView Then ScheduleIdleAutoLoad()
 
-            Dim pendingSelection As SilaWorkspaceDateRangeSelection = Nothing
+            Dim pendingSelection As VelratoWorkspaceDateRangeSelection = Nothing
             Dim resetPage As Boolean = False
             ' Dashboard requests that arrived before readiness were queued by
             ' QueueDashboardRequestUntilReady. Only the latest one is replayed here, with its date
@@ -1220,7 +1220,7 @@ Partial Public Class FrmWorkspaceManufacturing
         Return New AutoAnalyticsPayload() With {.Snapshot = snapshot, .Context = context}
     End Function
 
-    Private Async Function PrepareAutoMovementAsync(ByVal token As CancellationToken) As Task(Of SilaWorkspaceMovementPage)
+    Private Async Function PrepareAutoMovementAsync(ByVal token As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         Return Await PrepareMovementAsync(CreateAuthorizedDashboardContext(_activeDocumentType, 1), token)
     End Function
 
@@ -1245,7 +1245,7 @@ Partial Public Class FrmWorkspaceManufacturing
         End If
     End Function
 
-    Private Async Function PrepareAnalyticsAsync(ByVal context As SilaWorkspaceDashboardContext, ByVal externalToken As CancellationToken) As Task(Of SilaWorkspaceDashboardSnapshot)
+    Private Async Function PrepareAnalyticsAsync(ByVal context As SilaWorkspaceDashboardContext, ByVal externalToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
         If Not _canViewDashboard OrElse dashboard Is Nothing OrElse Not IndicatorsViewReady() Then Return Nothing
         ' Starting a new analytics load cancels the previous one. The version number also discards
         ' any older result that completes anyway.
@@ -1293,7 +1293,7 @@ Partial Public Class FrmWorkspaceManufacturing
         End If
     End Function
 
-    Private Async Function PrepareMovementAsync(ByVal context As SilaWorkspaceDashboardContext, ByVal externalToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage)
+    Private Async Function PrepareMovementAsync(ByVal context As SilaWorkspaceDashboardContext, ByVal externalToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         If Not _canViewDashboard OrElse dashboard Is Nothing OrElse Not IndicatorsViewReady() Then Return Nothing
         CancelAndDispose(_movementCancellation)
         _movementCancellation = CreateLinkedLoadTokenSource(externalToken)

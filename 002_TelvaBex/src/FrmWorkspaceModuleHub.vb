@@ -1,10 +1,10 @@
 Imports DevExpress.LookAndFeel
 
 Partial Public Class FrmWorkspaceModuleHub
-    Implements IVelratoWorkspaceModuleRoot, IVelratoWorkspaceRefreshableModule, IVelratoWorkspaceActivatableModule,
-        IVelratoWorkspaceModuleLifecycle, IVelratoWorkspacePersistentViewModule
+    Implements ISilaWorkspaceModuleRoot, ISilaWorkspaceRefreshableModule, ISilaWorkspaceActivatableModule,
+        ISilaWorkspaceModuleLifecycle, ISilaWorkspacePersistentViewModule
 
-    Public Property ModuleDefinition As VelratoWorkspaceModuleDefinition Implements IVelratoWorkspaceModuleRoot.ModuleDefinition
+    Public Property ModuleDefinition As VelratoWorkspaceModuleDefinition Implements ISilaWorkspaceModuleRoot.ModuleDefinition
     Public Event CommandRequested(ownerForm As Form, command As VelratoWorkspaceCommandDefinition)
     Public Event DetailRequested(ownerForm As Form, row As DataRow)
 
@@ -69,7 +69,7 @@ Partial Public Class FrmWorkspaceModuleHub
         Me.workspaceRibbonSurface.BindModule(Me.ModuleDefinition)
         Me.RefreshMyWorkCommands()
         _dashboardProvider = VelratoWorkspaceModuleDashboardProviderFactory.Create(Me.ModuleDefinition)
-        _pagedDashboardProvider = TryCast(_dashboardProvider, IVelratoWorkspacePagedModuleDashboardProvider)
+        _pagedDashboardProvider = TryCast(_dashboardProvider, ISilaWorkspacePagedModuleDashboardProvider)
         Me.ApplyWorkspaceAuthorization()
         Me.moduleDashboard.SelectView(Me.ModuleDefinition)
         Me.ConfigureContextualDashboardActions()
@@ -145,7 +145,7 @@ Partial Public Class FrmWorkspaceModuleHub
         End If
     End Sub
 
-    Public Sub ActivateWorkspaceView() Implements IVelratoWorkspaceActivatableModule.ActivateWorkspaceView
+    Public Sub ActivateWorkspaceView() Implements ISilaWorkspaceActivatableModule.ActivateWorkspaceView
         If MyBase.IsDisposed OrElse MyBase.Disposing Then
             Return
         End If
@@ -157,15 +157,15 @@ Partial Public Class FrmWorkspaceModuleHub
 
     Private _closing As Boolean
     Private _lifetimeCancellation As New System.Threading.CancellationTokenSource()
-    Private _dashboardProvider As IVelratoWorkspaceModuleDashboardProvider
-    Private _pagedDashboardProvider As IVelratoWorkspacePagedModuleDashboardProvider
+    Private _dashboardProvider As ISilaWorkspaceModuleDashboardProvider
+    Private _pagedDashboardProvider As ISilaWorkspacePagedModuleDashboardProvider
     Private _summaryCancellation As System.Threading.CancellationTokenSource
     Private _summaryVersion As Integer
     Private _summaryLoadInProgress As Boolean
     Private _refreshVersion As Long
     Private _canViewDashboard As Boolean
-    Private ReadOnly _autoLoadEligibility As New VelratoWorkspaceAutoLoadEligibility()
-    Private ReadOnly _autoReveal As New VelratoWorkspaceAutoRevealSequence(Of AutoSummaryPayload, VelratoWorkspaceMovementPage)() With {
+    Private ReadOnly _autoLoadEligibility As New SilaWorkspaceAutoLoadEligibility()
+    Private ReadOnly _autoReveal As New SilaWorkspaceAutoRevealSequence(Of AutoSummaryPayload, VelratoWorkspaceMovementPage)() With {
         .PrepareAnalyticsAsync = AddressOf PrepareAutoSummaryAsync,
         .PrepareMovementAsync = AddressOf PrepareAutoMovementAsync,
         .CanCommit = AddressOf CanCommitAutoReveal,
@@ -175,15 +175,15 @@ Partial Public Class FrmWorkspaceModuleHub
     Private _movementLoadInProgress As Boolean
     Private _workspaceReady As Boolean
     Private WithEvents _shell As New VelratoWorkspaceModuleShell()
-    Private ReadOnly _myWorkCommands As New VelratoWorkspaceMyWorkCommandList()
+    Private ReadOnly _myWorkCommands As New SilaWorkspaceMyWorkCommandList()
 
     Private NotInheritable Class AutoSummaryPayload
-        Public Property Snapshot As VelratoWorkspaceModuleDashboardSnapshot
+        Public Property Snapshot As SilaWorkspaceModuleDashboardSnapshot
         Public Property Context As VelratoWorkspaceModuleDashboardContext
     End Class
 
     Private Async Function RefreshSummarySectionAsync(context As VelratoWorkspaceModuleDashboardContext) As Task
-        Dim snapshot As VelratoWorkspaceModuleDashboardSnapshot = Await Me.PrepareSummaryAsync(context, System.Threading.CancellationToken.None)
+        Dim snapshot As SilaWorkspaceModuleDashboardSnapshot = Await Me.PrepareSummaryAsync(context, System.Threading.CancellationToken.None)
         ' The date selection is checked again here, and not only inside PrepareSummaryAsync. The
         ' user can change the range between the return and this bind.
         If snapshot IsNot Nothing AndAlso Not MyBase.IsDisposed AndAlso Not MyBase.Disposing AndAlso Me.MatchesCurrentDateSelection(context) Then
@@ -191,7 +191,7 @@ Partial Public Class FrmWorkspaceModuleHub
         End If
     End Function
 
-    Private Async Function PrepareSummaryAsync(context As VelratoWorkspaceModuleDashboardContext, externalToken As System.Threading.CancellationToken) As Task(Of VelratoWorkspaceModuleDashboardSnapshot)
+    Private Async Function PrepareSummaryAsync(context As VelratoWorkspaceModuleDashboardContext, externalToken As System.Threading.CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
         ' Cancels any earlier summary load before starting a new one, so only one summary request
         ' per hub is ever in flight. The version taken below marks this call as the newest; any
         ' call that has since been superseded drops its result.
@@ -204,7 +204,7 @@ Partial Public Class FrmWorkspaceModuleHub
         Me.UpdateDashboardLoadingState()
 
         Try
-            Dim snapshot As VelratoWorkspaceModuleDashboardSnapshot = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(Of VelratoWorkspaceModuleDashboardSnapshot)(
+            Dim snapshot As SilaWorkspaceModuleDashboardSnapshot = Await VelratoWorkspaceAnalyticsExecutionGate.RunAsync(Of SilaWorkspaceModuleDashboardSnapshot)(
                 Me.SchedulerModuleKey,
                 Function(gateToken As System.Threading.CancellationToken) Me._dashboardProvider.LoadAsync(context, gateToken),
                 token,
@@ -376,7 +376,7 @@ Partial Public Class FrmWorkspaceModuleHub
         Await Me.RefreshMovementSectionAsync(context)
     End Function
 
-    Public Async Sub RefreshWorkspaceData() Implements IVelratoWorkspaceRefreshableModule.RefreshWorkspaceData
+    Public Async Sub RefreshWorkspaceData() Implements ISilaWorkspaceRefreshableModule.RefreshWorkspaceData
         If Not Me._shell.IsIndicatorsVisibleView Then
             Return
         End If
@@ -407,7 +407,7 @@ Partial Public Class FrmWorkspaceModuleHub
     Private Async Function PrepareAutoSummaryAsync(token As System.Threading.CancellationToken) As Task(Of AutoSummaryPayload)
         Dim context As VelratoWorkspaceModuleDashboardContext = Me.moduleDashboard.CreateContext(Me.ModuleDefinition)
         Me.ApplyScopeToContext(context)
-        Dim snapshot As VelratoWorkspaceModuleDashboardSnapshot = Await Me.PrepareSummaryAsync(context, token)
+        Dim snapshot As SilaWorkspaceModuleDashboardSnapshot = Await Me.PrepareSummaryAsync(context, token)
         If snapshot Is Nothing Then
             Return Nothing
         End If
@@ -478,7 +478,7 @@ Partial Public Class FrmWorkspaceModuleHub
         Me.CancelIdleAutoLoad()
     End Sub
 
-    Private Sub IVelratoWorkspaceModuleLifecycle_Activate() Implements IVelratoWorkspaceModuleLifecycle.Activate
+    Private Sub IVelratoWorkspaceModuleLifecycle_Activate() Implements ISilaWorkspaceModuleLifecycle.Activate
         VelratoWorkspaceActiveLoadScheduler.ActivateModule(Me.SchedulerModuleKey)
         Me.ActivateWorkspaceView()
 
@@ -489,7 +489,7 @@ Partial Public Class FrmWorkspaceModuleHub
         End If
     End Sub
 
-    Private Sub LifecycleDeactivate() Implements IVelratoWorkspaceModuleLifecycle.Deactivate
+    Private Sub LifecycleDeactivate() Implements ISilaWorkspaceModuleLifecycle.Deactivate
         Me.CancelIdleAutoLoad()
         Me.LifecycleCancelPendingLoads()
         ' Local loads are cancelled before the scheduler releases the module.
@@ -578,18 +578,18 @@ Partial Public Class FrmWorkspaceModuleHub
         VelratoWorkspaceIdleAutoLoadCoordinator.CancelModule(Me.SchedulerModuleKey)
     End Sub
 
-    Private Sub LifecycleCancelPendingLoads() Implements IVelratoWorkspaceModuleLifecycle.CancelPendingLoads
+    Private Sub LifecycleCancelPendingLoads() Implements ISilaWorkspaceModuleLifecycle.CancelPendingLoads
         Threading.Interlocked.Increment(Me._refreshVersion)
         Me.CancelDashboardLoad()
     End Sub
 
-    Private ReadOnly Property IVelratoWorkspaceModuleLifecycle_CanEvict() As Boolean Implements IVelratoWorkspaceModuleLifecycle.CanEvict
+    Private ReadOnly Property IVelratoWorkspaceModuleLifecycle_CanEvict() As Boolean Implements ISilaWorkspaceModuleLifecycle.CanEvict
         Get
             Return Not MyBase.IsDisposed AndAlso Not MyBase.Disposing
         End Get
     End Property
 
-    Private ReadOnly Property IVelratoWorkspacePersistentViewModule_HasPersistentView() As Boolean Implements IVelratoWorkspacePersistentViewModule.HasPersistentView
+    Private ReadOnly Property IVelratoWorkspacePersistentViewModule_HasPersistentView() As Boolean Implements ISilaWorkspacePersistentViewModule.HasPersistentView
         Get
             Return Me.moduleDashboard IsNot Nothing AndAlso Not Me.moduleDashboard.IsDisposed
         End Get

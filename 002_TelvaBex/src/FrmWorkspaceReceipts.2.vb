@@ -26,7 +26,7 @@ Partial Public Class FrmWorkspaceReceipts
 
 #Region "Private fields"
 
-    Private WithEvents _shell As New SilaWorkspaceModuleShell
+    Private WithEvents _shell As New VelratoWorkspaceModuleShell
     Private ReadOnly _generatedSheetButtons As New List(Of BarButtonItem)
     Private ReadOnly _generatedModuleButtons As New List(Of BarButtonItem)
     Private ReadOnly _generatedModuleGroups As New List(Of RibbonPageGroup)
@@ -35,17 +35,17 @@ Partial Public Class FrmWorkspaceReceipts
     Private ReadOnly _documentCaptions As New Dictionary(Of Integer, String)
     Private ReadOnly _groupDocumentTypes As New Dictionary(Of RibbonPageGroup, Integer)
     Private _lifetimeCancellation As New CancellationTokenSource
-    Private ReadOnly _referenceLoadGate As New SilaWorkspaceReferenceLoadGate
+    Private ReadOnly _referenceLoadGate As New VelratoWorkspaceReferenceLoadGate
     Private ReadOnly _dynamicRibbonManager As New SilaWorkspaceDynamicRibbonManager
     Private ReadOnly _autoLoadEligibility As New SilaWorkspaceAutoLoadEligibility
     Private ReadOnly _autoReveal As New SilaWorkspaceAutoRevealSequence(Of
-                AutoAnalyticsPayload, SilaWorkspaceMovementPage) With {
+                AutoAnalyticsPayload, VelratoWorkspaceMovementPage) With {
                     .PrepareAnalyticsAsync = AddressOf PrepareAutoAnalyticsAsync,
                     .PrepareMovementAsync = AddressOf PrepareAutoMovementAsync,
                     .CanCommit = AddressOf CanCommitAutoReveal,
                     .CommitReveal = AddressOf CommitAutoReveal
                 }
-    Private ReadOnly _deferredLoadCoordinator As New SilaWorkspaceDeferredLoadCoordinator
+    Private ReadOnly _deferredLoadCoordinator As New VelratoWorkspaceDeferredLoadCoordinator
 
 #End Region
 
@@ -107,7 +107,7 @@ Partial Public Class FrmWorkspaceReceipts
         dashboard = newDashboard
         ' The control is placed on the page and stored in the field before it is initialised, so
         ' theme changes during initialisation reach it.
-        newDashboard.InitializeDashboard(SilaWorkspaceDashboardMode.Receipts, CanViewAmounts)
+        newDashboard.InitializeDashboard(VelratoWorkspaceDashboardMode.Receipts, CanViewAmounts)
         newDashboard.SetAccessState(SilaWorkspaceDashboardAccessState.Allowed, Nothing)
         Return newDashboard
     End Function
@@ -121,8 +121,8 @@ Partial Public Class FrmWorkspaceReceipts
 #Region "Module ribbon setup"
 
     Public Property WorkspaceRibbonCommands As List(Of SilaWorkspaceRibbonCommand)
-    Public Property ModuleDefinition As SilaWorkspaceModuleDefinition Implements ISilaWorkspaceModuleRoot.ModuleDefinition
-    Public Property ReceiptProfile As SilaWorkspaceReceiptProfile
+    Public Property ModuleDefinition As VelratoWorkspaceModuleDefinition Implements ISilaWorkspaceModuleRoot.ModuleDefinition
+    Public Property ReceiptProfile As VelratoWorkspaceReceiptProfile
     Public Property ModuleType As String = "Receipts"
     Public Property CanViewAmounts As Boolean = True
     Public Property CanOpenReport As Boolean = True
@@ -145,7 +145,7 @@ Partial Public Class FrmWorkspaceReceipts
 
     Private Sub FrmWorkspaceReceipts_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         If ReceiptProfile Is Nothing Then
-            ReceiptProfile = SilaWorkspaceReceiptProfile.CreateCombined()
+            ReceiptProfile = VelratoWorkspaceReceiptProfile.CreateCombined()
         End If
         ' A non-blank ModuleType in the profile overrides the default "Receipts".
         If Not String.IsNullOrWhiteSpace(ReceiptProfile.ModuleType) Then ModuleType = ReceiptProfile.ModuleType

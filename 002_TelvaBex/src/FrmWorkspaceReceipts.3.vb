@@ -12,7 +12,7 @@ Partial Public Class FrmWorkspaceReceipts
                ISilaWorkspacePersistentViewModule
 
     Private NotInheritable Class AutoAnalyticsPayload
-        Public Property Snapshot As SilaWorkspaceDashboardSnapshot
+        Public Property Snapshot As VelratoWorkspaceDashboardSnapshot
         Public Property Context As SilaWorkspaceDashboardContext
     End Class
 
@@ -271,7 +271,7 @@ Partial Public Class FrmWorkspaceReceipts
                 ScheduleIdleAutoLoad()
             End If
 
-            Dim sharedContext As SilaWorkspaceDateRangeSelection = Nothing
+            Dim sharedContext As VelratoWorkspaceDateRangeSelection = Nothing
             Dim resetSession As Boolean = False
             ' Applies a date range or page reset requested before the workspace was ready. The
             ' dashboard refreshes only when something was deferred and the user may view it.

@@ -10,8 +10,8 @@ Imports DevExpress.XtraTab
 
 Partial Public Class FrmWorkspaceReceipts
     Inherits XtraForm
-    Implements IVelratoWorkspaceModuleLifecycle
-    Implements IVelratoWorkspacePersistentViewModule
+    Implements ISilaWorkspaceModuleLifecycle
+    Implements ISilaWorkspacePersistentViewModule
 
     Private Async Function PrepareMovementAsync(context As VelratoWorkspaceDashboardContext, externalToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         Dim dashboardData = Me.dashboard

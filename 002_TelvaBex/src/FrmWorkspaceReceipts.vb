@@ -76,7 +76,7 @@ Partial Public Class FrmWorkspaceReceipts
         ' Indicator contexts always cover the current week and start at page 1.
         Dim period = SilaWorkspaceDateRangeHelper.CurrentWeek(Nothing)
         Dim context As New SilaWorkspaceDashboardContext() With {
-            .Mode = SilaWorkspaceDashboardMode.Receipts,
+            .Mode = VelratoWorkspaceDashboardMode.Receipts,
             .DocumentType = documentType,
             .FromDate = period.FromDate,
             .ToDate = period.ToDate,

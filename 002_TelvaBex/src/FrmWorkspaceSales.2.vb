@@ -8,8 +8,8 @@ Partial Public Class FrmWorkspaceSales
     Inherits DevExpress.XtraEditors.XtraForm
     Implements ISilaWorkspaceModuleRoot, ISilaWorkspaceRefreshableModule, ISilaWorkspaceActivatableModule, ISilaWorkspaceModuleLifecycle, ISilaWorkspacePersistentViewModule
 
-    Private Function CreateDocumentRibbonProjection(sheets As DataTable, requestVersion As Integer, scopeIdentity As String) As SilaWorkspaceDocumentRibbonProjectionSnapshot
-        Dim snapshot = New SilaWorkspaceDocumentRibbonProjectionSnapshot() With {
+    Private Function CreateDocumentRibbonProjection(sheets As DataTable, requestVersion As Integer, scopeIdentity As String) As VelratoWorkspaceDocumentRibbonProjectionSnapshot
+        Dim snapshot = New VelratoWorkspaceDocumentRibbonProjectionSnapshot() With {
             .ModuleKey = If(InvoiceProfile Is Nothing, String.Empty, InvoiceProfile.ModuleKey),
             .ScopeIdentity = If(scopeIdentity, String.Empty),
             .RequestVersion = requestVersion
@@ -75,7 +75,7 @@ Partial Public Class FrmWorkspaceSales
         Return snapshot
     End Function
 
-    Private Sub CommitDocumentRibbonProjection(projection As SilaWorkspaceDocumentRibbonProjectionSnapshot)
+    Private Sub CommitDocumentRibbonProjection(projection As VelratoWorkspaceDocumentRibbonProjectionSnapshot)
         ' An incomplete snapshot is ignored, and the ribbon keeps its current state.
         If projection Is Nothing OrElse Not projection.IsComplete Then
             Return
@@ -102,7 +102,7 @@ Partial Public Class FrmWorkspaceSales
         End Try
     End Sub
 
-    Private Sub ApplyDocumentRibbonProjection(projection As SilaWorkspaceDocumentRibbonProjectionSnapshot)
+    Private Sub ApplyDocumentRibbonProjection(projection As VelratoWorkspaceDocumentRibbonProjectionSnapshot)
         ' These are rebuilt on every commit. A page that is not projected, or not visible, stays
         ' out of _availableDocumentPages.
         _documentCaptions.Clear()
@@ -286,7 +286,7 @@ Partial Public Class FrmWorkspaceSales
         Dim activeCommandItemKeys As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
         If CanOpenReport Then
-            If InvoiceProfile.DashboardMode = SilaWorkspaceDashboardMode.Sales OrElse InvoiceProfile.DashboardMode = SilaWorkspaceDashboardMode.Purchases Then
+            If InvoiceProfile.DashboardMode = VelratoWorkspaceDashboardMode.Sales OrElse InvoiceProfile.DashboardMode = VelratoWorkspaceDashboardMode.Purchases Then
                 activeCommandItemKeys.Add("BarFatoraHaraka")
             End If
         End If

@@ -35,7 +35,7 @@ Partial Public Class FrmWorkspaceSales
     End Sub
 
     Private Sub AdditionalCommand_ItemClick(sender As Object, e As ItemClickEventArgs)
-        Dim definition = TryCast(e.Item.Tag, SilaWorkspaceCommandDefinition)
+        Dim definition = TryCast(e.Item.Tag, VelratoWorkspaceCommandDefinition)
         If definition Is Nothing OrElse Not definition.Enabled Then Return
 
         Dim host = TryCast(MdiParent, FrmMain)
@@ -153,7 +153,7 @@ Partial Public Class FrmWorkspaceSales
         Return dashboard.CurrentPage = payload.Context.PageIndex
     End Function
 
-    Private Sub CommitAutoReveal(payload As AutoAnalyticsPayload, page As SilaWorkspaceMovementPage)
+    Private Sub CommitAutoReveal(payload As AutoAnalyticsPayload, page As VelratoWorkspaceMovementPage)
         ' Layout is suspended so analytics and movement bind in one layout pass. Finally resumes
         ' it even if a bind throws.
         dashboard.SuspendLayout()
@@ -349,7 +349,7 @@ Partial Public Class FrmWorkspaceSales
             context.DataScope = authorization.Scope
             ' Margin is shown only in Sales dashboard mode, with amounts visible and
             ' BarMojmalDakhl allowed. InvoiceProfile must be set here.
-            context.CanViewInvoiceMargin = InvoiceProfile.DashboardMode = SilaWorkspaceDashboardMode.Sales AndAlso
+            context.CanViewInvoiceMargin = InvoiceProfile.DashboardMode = VelratoWorkspaceDashboardMode.Sales AndAlso
                                            CanViewAmounts AndAlso authorization.IsCommandAllowed("BarMojmalDakhl", True)
         End If
         Return context
@@ -375,7 +375,7 @@ Partial Public Class FrmWorkspaceSales
         dashboard.ShowError("تعذر تحميل بيانات " & InvoiceProfile.ModuleCaption & ": " & ex.Message)
     End Sub
 
-    Private Function GetCatalogDocumentCommand(documentType As Integer) As SilaWorkspaceCommandDefinition
+    Private Function GetCatalogDocumentCommand(documentType As Integer) As VelratoWorkspaceCommandDefinition
         If ModuleDefinition Is Nothing OrElse ModuleDefinition.Groups Is Nothing Then Return Nothing
 
         Dim expectedItemName = GetSourceItemName(documentType)
@@ -594,7 +594,7 @@ Partial Public Class FrmWorkspaceSales
         If visible AndAlso _ordersProvider Is Nothing Then
             Dim isPurchases = String.Equals(InvoiceProfile.ModuleKey, "Purchases", StringComparison.OrdinalIgnoreCase)
             _ordersProvider = New SilaOrderWorkflowDashboardProvider(isPurchases)
-            _ordersModule = New SilaWorkspaceModuleDefinition() With {
+            _ordersModule = New VelratoWorkspaceModuleDefinition() With {
                 .Key = If(ModuleDefinition Is Nothing, InvoiceProfile.ModuleKey, ModuleDefinition.Key) & ".Orders",
                 .Caption = If(isPurchases, "أوامر الشراء", "أوامر البيع"),
                 .DashboardProviderKey = _ordersProvider.ProviderKey

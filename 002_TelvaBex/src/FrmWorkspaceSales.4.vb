@@ -10,11 +10,11 @@ Imports DevExpress.XtraTab
 
 Partial Public Class FrmWorkspaceSales
     Inherits XtraForm
-    Implements IVelratoWorkspaceModuleRoot
-    Implements IVelratoWorkspaceRefreshableModule
-    Implements IVelratoWorkspaceActivatableModule
-    Implements IVelratoWorkspaceModuleLifecycle
-    Implements IVelratoWorkspacePersistentViewModule
+    Implements ISilaWorkspaceModuleRoot
+    Implements ISilaWorkspaceRefreshableModule
+    Implements ISilaWorkspaceActivatableModule
+    Implements ISilaWorkspaceModuleLifecycle
+    Implements ISilaWorkspacePersistentViewModule
 
     Private NotInheritable Class SalesSheetCommand
         Public Property DocumentType() As Integer
@@ -344,7 +344,7 @@ Partial Public Class FrmWorkspaceSales
         ' "barWorkspaceInvoiceSheet3_12".
         Dim itemKey = "barWorkspaceInvoiceSheet" + documentType.ToString(CultureInfo.InvariantCulture) + "_" +
                       sheetId.ToString(CultureInfo.InvariantCulture)
-        Dim item = VelratoWorkspaceDynamicRibbonManager.FindGeneratedItemByKey(_generatedSheetButtons,
+        Dim item = SilaWorkspaceDynamicRibbonManager.FindGeneratedItemByKey(_generatedSheetButtons,
                                                                             itemKey)
         ' The item is checked again because buttons can change after the quick-new list was bound.
         If item IsNot Nothing AndAlso item.Enabled AndAlso item.Visibility <> BarItemVisibility.Never Then

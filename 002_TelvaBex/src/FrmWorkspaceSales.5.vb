@@ -39,7 +39,7 @@ Partial Public Class FrmWorkspaceSales
     Private Async Function PrepareAutoAnalyticsAsync(token As CancellationToken) As Task(Of AutoAnalyticsPayload)
         Dim context As SilaWorkspaceDashboardContext =
             CreateAuthorizedDashboardContext(_activeDocumentType, 1)
-        Dim snapshot As SilaWorkspaceDashboardSnapshot =
+        Dim snapshot As VelratoWorkspaceDashboardSnapshot =
             Await PrepareAnalyticsAsync(context, token)
         ' A missing snapshot gives no payload.
         Return If(snapshot Is Nothing,
@@ -47,7 +47,7 @@ Partial Public Class FrmWorkspaceSales
                   New AutoAnalyticsPayload With {.Snapshot = snapshot, .Context = context})
     End Function
 
-    Private Async Function PrepareAutoMovementAsync(token As CancellationToken) As Task(Of SilaWorkspaceMovementPage)
+    Private Async Function PrepareAutoMovementAsync(token As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         Return Await PrepareMovementAsync(CreateAuthorizedDashboardContext(_activeDocumentType, 1),
                                           token)
     End Function
@@ -68,7 +68,7 @@ Partial Public Class FrmWorkspaceSales
     End Function
 
     Private Async Function RefreshAnalyticsAsync(context As SilaWorkspaceDashboardContext) As Task
-        Dim snapshot As SilaWorkspaceDashboardSnapshot = Await PrepareAnalyticsAsync(context, CancellationToken.None)
+        Dim snapshot As VelratoWorkspaceDashboardSnapshot = Await PrepareAnalyticsAsync(context, CancellationToken.None)
         ' The form may have closed or the date selection changed during the await, so an outdated
         ' snapshot is never bound.
         If snapshot Is Nothing OrElse IsDisposed OrElse Disposing OrElse

@@ -2,7 +2,7 @@ Imports System.Threading
 Imports DevExpress.XtraEditors
 Partial Public Class FrmWorkspaceSales
     Inherits XtraForm
-    Implements IVelratoWorkspaceModuleRoot, IVelratoWorkspaceRefreshableModule, IVelratoWorkspaceActivatableModule, IVelratoWorkspaceModuleLifecycle, IVelratoWorkspacePersistentViewModule
+    Implements ISilaWorkspaceModuleRoot, ISilaWorkspaceRefreshableModule, ISilaWorkspaceActivatableModule, ISilaWorkspaceModuleLifecycle, ISilaWorkspacePersistentViewModule
 
     ''' <summary>
     ''' Returns Nothing when the dashboard is unavailable, the view is not ready, or the load was

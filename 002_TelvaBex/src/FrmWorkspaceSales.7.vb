@@ -11,7 +11,7 @@ Imports DevExpress.XtraTreeList
 
 Partial Public Class FrmWorkspaceSales
     Inherits XtraForm
-    Implements IVelratoWorkspaceModuleRoot, IVelratoWorkspaceRefreshableModule, IVelratoWorkspaceActivatableModule, IVelratoWorkspaceModuleLifecycle, IVelratoWorkspacePersistentViewModule
+    Implements ISilaWorkspaceModuleRoot, ISilaWorkspaceRefreshableModule, ISilaWorkspaceActivatableModule, ISilaWorkspaceModuleLifecycle, ISilaWorkspacePersistentViewModule
 
 
     Private Async Sub dashboard_AnalysisDimensionChanged() Handles dashboard.AnalysisDimensionChanged

@@ -3,7 +3,7 @@ Partial Public Class FrmWorkspaceSales
     Implements ISilaWorkspaceModuleRoot, ISilaWorkspaceRefreshableModule, ISilaWorkspaceActivatableModule,
                ISilaWorkspaceModuleLifecycle, ISilaWorkspacePersistentViewModule
 
-    Public Delegate Sub CommandRequestedEventHandler(ownerForm As Form, command As SilaWorkspaceCommandDefinition)
+    Public Delegate Sub CommandRequestedEventHandler(ownerForm As Form, command As VelratoWorkspaceCommandDefinition)
     ''' <summary>
     ''' Carries the calling form, form type, title, selected ID and sheet, so the host can open that
     ''' exact document.

@@ -57,7 +57,7 @@ Partial Class FrmWorkspaceSales
     Private _configuredCanViewAmounts As Boolean
     Private _configuredCanOpenReport As Boolean
     Private _ordersProvider As SilaOrderWorkflowDashboardProvider
-    Private _ordersModule As SilaWorkspaceModuleDefinition
+    Private _ordersModule As VelratoWorkspaceModuleDefinition
     Private _ordersLoaded As Boolean
     Private _ordersVersion As Integer
     Private _ordersCancellation As System.Threading.CancellationTokenSource

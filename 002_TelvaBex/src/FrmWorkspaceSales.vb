@@ -4,7 +4,7 @@ Partial Public Class FrmWorkspaceSales
     Inherits DevExpress.XtraEditors.XtraForm
     Implements ISilaWorkspaceModuleRoot, ISilaWorkspaceRefreshableModule, ISilaWorkspaceActivatableModule, ISilaWorkspaceModuleLifecycle, ISilaWorkspacePersistentViewModule
 
-    Private WithEvents _shell As New SilaWorkspaceModuleShell()
+    Private WithEvents _shell As New VelratoWorkspaceModuleShell()
 
     Public Sub New()
         InitializeComponent()
@@ -47,8 +47,8 @@ Partial Public Class FrmWorkspaceSales
             _WorkspaceRibbonCommands = value
         End Set
     End Property
-    Public Property ModuleDefinition As SilaWorkspaceModuleDefinition Implements ISilaWorkspaceModuleRoot.ModuleDefinition
-    Public Property InvoiceProfile As SilaWorkspaceInvoiceProfile = SilaWorkspaceInvoiceProfile.CreateSales()
+    Public Property ModuleDefinition As VelratoWorkspaceModuleDefinition Implements ISilaWorkspaceModuleRoot.ModuleDefinition
+    Public Property InvoiceProfile As VelratoWorkspaceInvoiceProfile = VelratoWorkspaceInvoiceProfile.CreateSales()
     Public Property CanViewAmounts As Boolean = True
     Public Property CanOpenReport As Boolean = True
     Public Property ReportSvgImage As DevExpress.Utils.Svg.SvgImage
@@ -75,22 +75,22 @@ Partial Public Class FrmWorkspaceSales
     Private ReadOnly _pageDocumentTypes As New Dictionary(Of DevExpress.XtraBars.Ribbon.RibbonPage, Integer)()
     Private ReadOnly _availableDocumentPages As New HashSet(Of DevExpress.XtraBars.Ribbon.RibbonPage)()
     Private _lifetimeCancellation As New CancellationTokenSource()
-    Private ReadOnly _referenceLoadGate As New SilaWorkspaceReferenceLoadGate()
+    Private ReadOnly _referenceLoadGate As New VelratoWorkspaceReferenceLoadGate()
     Private ReadOnly _dynamicRibbonManager As New SilaWorkspaceDynamicRibbonManager()
     Private ReadOnly _autoLoadEligibility As New SilaWorkspaceAutoLoadEligibility()
-    Private ReadOnly _autoReveal As New SilaWorkspaceAutoRevealSequence(Of AutoAnalyticsPayload, SilaWorkspaceMovementPage)() With {
+    Private ReadOnly _autoReveal As New SilaWorkspaceAutoRevealSequence(Of AutoAnalyticsPayload, VelratoWorkspaceMovementPage)() With {
         .PrepareAnalyticsAsync = AddressOf PrepareAutoAnalyticsAsync,
         .PrepareMovementAsync = AddressOf PrepareAutoMovementAsync,
         .CanCommit = AddressOf CanCommitAutoReveal,
         .CommitReveal = AddressOf CommitAutoReveal}
-    Private ReadOnly _deferredLoadCoordinator As New SilaWorkspaceDeferredLoadCoordinator()
+    Private ReadOnly _deferredLoadCoordinator As New VelratoWorkspaceDeferredLoadCoordinator()
     Private _myWorkLoadedAtUtc As DateTime = DateTime.MinValue
 
     Private Sub FrmWorkspaceSales_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' The property can be set to Nothing before the form loads. Every step below dereferences
         ' InvoiceProfile, so a sales profile is restored first.
         If InvoiceProfile Is Nothing Then
-            InvoiceProfile = SilaWorkspaceInvoiceProfile.CreateSales()
+            InvoiceProfile = VelratoWorkspaceInvoiceProfile.CreateSales()
         End If
 
         Dim oMainForm = TryCast(Me.Owner, FrmMain)

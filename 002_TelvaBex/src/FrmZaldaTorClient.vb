@@ -160,7 +160,7 @@ Partial Public Class FrmZaldaTorClient
     Private _environmentSnapshotAttached As Boolean
     Private _supportAccessBlocked As Boolean
     Private _supportConnectionFailed As Boolean
-    Private _lastSupportFailure As VelratoFailureRecord
+    Private _lastSupportFailure As SilaFailureRecord
     Private _lastSupportFailureUtc As Date
     Private _problemRecordStartIcon As DevExpress.Utils.Svg.SvgImage
     Private _layoutDirty As Boolean

@@ -1482,7 +1482,7 @@ Public NotInheritable Class HospitalBootstrapService
             End If
 
             ' Template items are created through the same item creation service as user-created items.
-            Dim request = New SilaItemCreationRequest With {
+            Dim request = New VelratoItemCreationRequest With {
                 .ItemName = If(englishName.Length > 0, englishName, item.Name),
                 .IsApprovedSystemGenerated = True,
                 .ItemCategoryID = categories(item.Kind),

@@ -7,5 +7,5 @@ Public Interface IArchiveAudioRecorder
     ''' </summary>
     Sub [Resume]()
     Sub Finish()
-    Function Poll() As SilaAudioStatus
+    Function Poll() As VelratoAudioStatus
 End Interface

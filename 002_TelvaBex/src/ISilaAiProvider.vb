@@ -7,5 +7,5 @@ Public Interface ISilaAiProvider
     ''' Takes the system prompt, message history, tool definitions and options, and can be
     ''' cancelled.
     ''' </summary>
-    Function ChatAsync(ByVal systemPrompt As String, ByVal messages As IList(Of SilaAiChatMessage), ByVal tools As IList(Of SilaAiToolDefinition), ByVal options As SilaAiChatOptions, ByVal cancellationToken As CancellationToken) As Task(Of SilaAiChatResult)
+    Function ChatAsync(ByVal systemPrompt As String, ByVal messages As IList(Of VelratoAiChatMessage), ByVal tools As IList(Of SilaAiToolDefinition), ByVal options As VelratoAiChatOptions, ByVal cancellationToken As CancellationToken) As Task(Of VelratoAiChatResult)
 End Interface

@@ -1,5 +1,5 @@
 Public Interface ISilaBranchMachineProbe
-    Function ListInstances() As List(Of SilaBranchSqlInstance)
+    Function ListInstances() As List(Of VelratoBranchSqlInstance)
     ''' <summary>
     ''' Returns Nullable(Of Boolean), so Nothing is a third outcome beside True and False.
     ''' </summary>

@@ -6,7 +6,7 @@ Imports System.Threading
 ''' </summary>
 Friend Interface ISilaCalbeRoGateway
     ReadOnly Property AccountScope As String
-    Function CreateSessionAsync(ByVal request As SilaWhatsAppSessionCreateRequest, ByVal cancellationToken As CancellationToken) As Task(Of SilaMicroVisionSessionRecord)
+    Function CreateSessionAsync(ByVal request As VelratoWhatsAppSessionCreateRequest, ByVal cancellationToken As CancellationToken) As Task(Of SilaMicroVisionSessionRecord)
     Function ListSessionsAsync(ByVal cancellationToken As CancellationToken) As Task(Of IList(Of SilaMicroVisionSessionRecord))
     ''' <summary>
     ''' ConnectSessionAsync returns a connection record. GetQrCodeAsync and GetStatusAsync return

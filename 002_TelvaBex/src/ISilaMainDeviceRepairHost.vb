@@ -1,9 +1,9 @@
 Public Interface ISilaMainDeviceRepairHost
     ' ▸ قاعدة الشركة
     Function CompanyConnected() As Boolean
-    Function RepairCompany(ByVal questions As SilaMainDeviceRepairQuestions, ByVal progress As Action(Of String)) As SilaWebRepairReport
+    Function RepairCompany(ByVal questions As SilaMainDeviceRepairQuestions, ByVal progress As Action(Of String)) As VelratoWebRepairReport
     ' ▸ الخدمة
-    Function ServiceState() As SilaServiceInstaller.ServiceState
+    Function ServiceState() As VelratoServiceInstaller.ServiceState
     Function ServiceOutdated() As Boolean
     Function ServiceOtherServer() As String
     ''' <summary>

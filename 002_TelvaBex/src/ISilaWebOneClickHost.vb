@@ -24,7 +24,7 @@ Public Interface ISilaWebOneClickHost
     ''' RegisterSecureLink takes a slug and a typed flag; RegisterOnline takes only a slug.
     ''' </summary>
     Function RegisterSecureLink(ByVal slug As String, ByVal typed As Boolean) As SilaWebOneClickAnswer
-    Function RunElevated(ByVal plan As SilaWebElevatedPlan) As SilaWebOneClickAnswer
+    Function RunElevated(ByVal plan As VelratoWebElevatedPlan) As SilaWebOneClickAnswer
     ' ▸ النفق
     Function PrepareTunnel() As SilaWebOneClickTunnel
     ''' <summary>

@@ -125,7 +125,7 @@ Public NotInheritable Class VelratoInventoryValuationPreview
 
     Public Property Warnings As New List(Of String)()
 
-    Public Property ReviewIssues As New List(Of VelratoManufacturingReviewIssue)()
+    Public Property ReviewIssues As New List(Of SilaManufacturingReviewIssue)()
 
     Public ReadOnly Property NeedsSourceReview As Boolean
         Get
@@ -264,7 +264,7 @@ Friend NotInheritable Class VelratoInventoryValuationJournalChange
     'حين يكون الصنف موزونًا بكمية مختلفة عن مبلغه في تلك الفاتورة
     Public Property CurrencyAmounts As New Dictionary(Of Long, Decimal)()
 
-    Public Property NewExpenseRows As New List(Of VelratoManufacturingExpenseJournalRow)()
+    Public Property NewExpenseRows As New List(Of SilaManufacturingExpenseJournalRow)()
 
     Public Property NewCostLegs As New List(Of VelratoInventoryValuationNewCostLeg)()
 
@@ -296,9 +296,9 @@ End Class
 Friend NotInheritable Class VelratoCountJournalBindingException
     Inherits InvalidOperationException
 
-    Public ReadOnly Property Reason As VelratoManufacturingReviewReason
+    Public ReadOnly Property Reason As SilaManufacturingReviewReason
 
-    Public Sub New(ByVal reason As VelratoManufacturingReviewReason, ByVal message As String)
+    Public Sub New(ByVal reason As SilaManufacturingReviewReason, ByVal message As String)
         MyBase.New(message)
         Me.Reason = reason
     End Sub

@@ -321,8 +321,8 @@ Public Module JsonActivationHelper
         Return CreateDurableStore().ExecuteWithLock(operation)
     End Function
 
-    Friend Function CreateResetStore() As SilaActivationResetStore
-        Return New SilaActivationResetStore(
+    Friend Function CreateResetStore() As VelratoActivationResetStore
+        Return New VelratoActivationResetStore(
             JsonActivationFilePath,
             LegacyJsonActivationFilePath,
             Path.Combine(Application.StartupPath, "UserLic.dll"))
@@ -535,7 +535,7 @@ Public Module JsonActivationHelper
            String.IsNullOrWhiteSpace(model.System_Serial) OrElse
            String.IsNullOrWhiteSpace(model.ActivationType) Then Return False
         If model.IsModernLicense Then
-            If SilaClientLicenseState.ParseLicenseKind(model.LicenseKind) = SilaLicenseKind.Unknown OrElse
+            If VelratoClientLicenseState.ParseLicenseKind(model.LicenseKind) = SilaLicenseKind.Unknown OrElse
                String.IsNullOrWhiteSpace(model.LicenseStatus) Then Return False
         End If
 
@@ -575,7 +575,7 @@ Public Module JsonActivationHelper
            String.IsNullOrWhiteSpace(model.AuthorityStopScope) OrElse
            model.AuthorityDecisionUtc = Nothing Then Return False
         If model.IsModernLicense Then
-            If SilaClientLicenseState.ParseLicenseKind(model.LicenseKind) = SilaLicenseKind.Unknown OrElse
+            If VelratoClientLicenseState.ParseLicenseKind(model.LicenseKind) = SilaLicenseKind.Unknown OrElse
                String.IsNullOrWhiteSpace(model.LicenseStatus) Then Return False
         End If
         Dim decision = model.AuthorityDecision.Trim().ToUpperInvariant()
@@ -586,7 +586,7 @@ Public Module JsonActivationHelper
         ' A modern ACTIVE snapshot must also pass the trustworthy-snapshot check. A missing
         ' LastServerUtc is passed as False.
         If model.IsModernLicense AndAlso decision = "ACTIVE" AndAlso
-           Not SilaClientLicenseState.IsTrustworthyActiveSnapshotFields(
+           Not VelratoClientLicenseState.IsTrustworthyActiveSnapshotFields(
                 resultCode, decision, stopScope, model.LicenseKind, model.LicenseStatus,
                 model.LastServerUtc, model.LastServerUtc <> Nothing, model.AuthorityDecisionUtc) Then
             Return False

@@ -11,7 +11,7 @@ Public NotInheritable Class SilaLicenseAuthorityPolicy
     Private Sub New()
     End Sub
 
-    Public Shared Function Classify(resultCode As String, decisionClass As String, stopScope As String, decisionUtc As Date?) As SilaLicenseAuthorityDecision
+    Public Shared Function Classify(resultCode As String, decisionClass As String, stopScope As String, decisionUtc As Date?) As VelratoLicenseAuthorityDecision
         Dim normalizedCode = Normalize(resultCode)
         Dim normalizedDecision = Normalize(decisionClass)
         Dim normalizedScope = Normalize(stopScope)
@@ -42,7 +42,7 @@ Public NotInheritable Class SilaLicenseAuthorityPolicy
         Return CreateDecision(SilaLicenseAuthorityKind.Inconclusive, normalizedCode, SilaLicenseStopScope.None, Nothing)
     End Function
 
-    Public Shared Function Unavailable(Optional resultCode As String = "") As SilaLicenseAuthorityDecision
+    Public Shared Function Unavailable(Optional resultCode As String = "") As VelratoLicenseAuthorityDecision
         Return CreateDecision(SilaLicenseAuthorityKind.Unavailable, Normalize(resultCode), SilaLicenseStopScope.None, Nothing)
     End Function
 
@@ -72,8 +72,8 @@ Public NotInheritable Class SilaLicenseAuthorityPolicy
         End Select
     End Function
 
-    Private Shared Function CreateDecision(kind As SilaLicenseAuthorityKind, resultCode As String, stopScope As SilaLicenseStopScope, confirmedAtUtc As Date?) As SilaLicenseAuthorityDecision
-        Return New SilaLicenseAuthorityDecision With {
+    Private Shared Function CreateDecision(kind As SilaLicenseAuthorityKind, resultCode As String, stopScope As SilaLicenseStopScope, confirmedAtUtc As Date?) As VelratoLicenseAuthorityDecision
+        Return New VelratoLicenseAuthorityDecision With {
             .Kind = kind,
             .ResultCode = resultCode,
             .StopScope = stopScope,

@@ -90,25 +90,25 @@ End Class
 ''' operation.
 ''' </summary>
 Public NotInheritable Class VelratoGroupedRequest
-    Public ReadOnly Operation As VelratoGroupedOperation
+    Public ReadOnly Operation As SilaGroupedOperation
     Public ReadOnly AppCode, ActivationCode, DeviceFingerprint, ResourceKind, ResourceKey As String
     Public ReadOnly BusinessId As Guid
     Public ReadOnly ExpectedAgreementId, ExpectedDeviceSeatId, ExpectedResourceSeatId, Epoch As Long
-    Public Sub New(operation As VelratoGroupedOperation, appCode As String, activationCode As String, deviceFingerprint As String, businessId As Guid, epoch As Long, Optional expectedAgreementId As Long = 0L, Optional expectedDeviceSeatId As Long = 0L, Optional resourceKind As String = Nothing, Optional resourceKey As String = Nothing, Optional expectedResourceSeatId As Long = 0L, Optional replacementRequestId As Guid = Nothing, Optional previousActivationCode As String = Nothing)
-        If Not [Enum].IsDefined(GetType(VelratoGroupedOperation), operation) Then Throw New ArgumentException("Unknown grouped operation.")
+    Public Sub New(operation As SilaGroupedOperation, appCode As String, activationCode As String, deviceFingerprint As String, businessId As Guid, epoch As Long, Optional expectedAgreementId As Long = 0L, Optional expectedDeviceSeatId As Long = 0L, Optional resourceKind As String = Nothing, Optional resourceKey As String = Nothing, Optional expectedResourceSeatId As Long = 0L, Optional replacementRequestId As Guid = Nothing, Optional previousActivationCode As String = Nothing)
+        If Not [Enum].IsDefined(GetType(SilaGroupedOperation), operation) Then Throw New ArgumentException("Unknown grouped operation.")
         CheckText(appCode, 50)
         CheckText(activationCode, 75)
         If epoch <= 0 Then Throw New ArgumentException("A captured positive context epoch is required.")
         ' ResolveDevice is the only operation that may omit the fingerprint and the business
         ' scope.
-        If operation <> VelratoGroupedOperation.ResolveDevice Then CheckText(deviceFingerprint, 200)
-        If operation <> VelratoGroupedOperation.ResolveDevice AndAlso businessId = Guid.Empty Then Throw New ArgumentException("Explicit business scope is required.")
+        If operation <> SilaGroupedOperation.ResolveDevice Then CheckText(deviceFingerprint, 200)
+        If operation <> SilaGroupedOperation.ResolveDevice AndAlso businessId = Guid.Empty Then Throw New ArgumentException("Explicit business scope is required.")
         ' The agreement id and device seat id are either both zero or both positive. For example,
         ' (5, 0) is rejected.
         If expectedAgreementId < 0 OrElse expectedDeviceSeatId < 0 OrElse expectedResourceSeatId < 0 OrElse (expectedAgreementId = 0) <> (expectedDeviceSeatId = 0) Then Throw New ArgumentException("Incomplete expected identity.")
         ' Only ResolveDevice and Activate may run without an expected identity.
-        If operation <> VelratoGroupedOperation.ResolveDevice AndAlso operation <> VelratoGroupedOperation.Activate AndAlso expectedAgreementId = 0 Then Throw New ArgumentException("A previously authenticated agreement/device identity is required.")
-        If operation = VelratoGroupedOperation.ResourceLease Then
+        If operation <> SilaGroupedOperation.ResolveDevice AndAlso operation <> SilaGroupedOperation.Activate AndAlso expectedAgreementId = 0 Then Throw New ArgumentException("A previously authenticated agreement/device identity is required.")
+        If operation = SilaGroupedOperation.ResourceLease Then
             ' The match is case-sensitive, so "ai" is rejected.
             If resourceKind <> "WhatsApp" AndAlso resourceKind <> "AI" Then Throw New ArgumentException("Unsupported resource kind.")
             If Not IsCanonicalResource(resourceKind, resourceKey) Then Throw New ArgumentException("Canonical resource identity is required.")
@@ -116,7 +116,7 @@ Public NotInheritable Class VelratoGroupedRequest
             Throw New ArgumentException("Resource identity is invalid for this operation.")
         End If
         ' A replacement request id is accepted only with Activate.
-        If replacementRequestId <> Guid.Empty AndAlso operation <> VelratoGroupedOperation.Activate Then Throw New ArgumentException("Replacement requires explicit activation.")
+        If replacementRequestId <> Guid.Empty AndAlso operation <> SilaGroupedOperation.Activate Then Throw New ArgumentException("Replacement requires explicit activation.")
         ' A Nothing previous code is allowed. It is only length-checked and is stored untrimmed.
         If If(previousActivationCode, "").Length > 75 Then Throw New ArgumentException("Invalid previous activation identity.")
         Me.ReplacementRequestId = replacementRequestId
@@ -194,10 +194,10 @@ End Class
 
 Public NotInheritable Class VelratoGroupedResponse
     Public ReadOnly Request As VelratoGroupedRequest
-    Public ReadOnly Outcome As VelratoGroupedOutcome, ResultCode As String, Scope As VelratoGroupedDenialScope
+    Public ReadOnly Outcome As SilaGroupedOutcome, ResultCode As String, Scope As SilaGroupedDenialScope
     Public ReadOnly AgreementId, DeviceSeatId, ResourceSeatId As Long, ServerUtc, DecisionUtc, LeaseUntilUtc As Date?
     Public ReadOnly DeviceTerms As VelratoGroupedDeviceTerms, Businesses As ReadOnlyCollection(Of VelratoGroupedBusiness)
-    Friend Sub New(request As VelratoGroupedRequest, outcome As VelratoGroupedOutcome, resultCode As String, Optional scope As VelratoGroupedDenialScope = VelratoGroupedDenialScope.None, Optional agreementId As Long = 0, Optional deviceSeatId As Long = 0, Optional resourceSeatId As Long = 0, Optional serverUtc As Date? = Nothing, Optional decisionUtc As Date? = Nothing, Optional leaseUntilUtc As Date? = Nothing, Optional terms As VelratoGroupedDeviceTerms = Nothing, Optional businesses As List(Of VelratoGroupedBusiness) = Nothing)
+    Friend Sub New(request As VelratoGroupedRequest, outcome As SilaGroupedOutcome, resultCode As String, Optional scope As SilaGroupedDenialScope = SilaGroupedDenialScope.None, Optional agreementId As Long = 0, Optional deviceSeatId As Long = 0, Optional resourceSeatId As Long = 0, Optional serverUtc As Date? = Nothing, Optional decisionUtc As Date? = Nothing, Optional leaseUntilUtc As Date? = Nothing, Optional terms As VelratoGroupedDeviceTerms = Nothing, Optional businesses As List(Of VelratoGroupedBusiness) = Nothing)
         Me.Request = request : Me.Outcome = outcome : Me.ResultCode = resultCode : Me.Scope = scope
         Me.AgreementId = agreementId : Me.DeviceSeatId = deviceSeatId : Me.ResourceSeatId = resourceSeatId
         Me.ServerUtc = serverUtc : Me.DecisionUtc = decisionUtc : Me.LeaseUntilUtc = leaseUntilUtc

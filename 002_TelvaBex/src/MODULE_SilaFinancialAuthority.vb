@@ -67,10 +67,10 @@ Friend NotInheritable Class SilaCapturedFinancialRead
     ''' One captured read per thread. The constructor rejects nesting.
     ''' </summary>
     <ThreadStatic> Private Shared active As SilaCapturedFinancialRead
-    Private ReadOnly context As SilaReportStudioContext, connection As SqlConnection, transaction As SqlTransaction, threadID As Integer
+    Private ReadOnly context As VelratoReportStudioContext, connection As SqlConnection, transaction As SqlTransaction, threadID As Integer
     Private failed As Exception, disposed As Boolean, complete As Boolean
 
-    Private Sub New(ByVal captured As SilaReportStudioContext)
+    Private Sub New(ByVal captured As VelratoReportStudioContext)
         If active IsNot Nothing Then Throw New InvalidOperationException("A financial read is already active.")
         SilaReportStudioService.DemandCurrentAuthority(captured)
         context = captured : threadID = Threading.Thread.CurrentThread.ManagedThreadId
@@ -98,11 +98,11 @@ Friend NotInheritable Class SilaCapturedFinancialRead
         End Try
     End Sub
 
-    Friend Shared Function Begin(ByVal context As SilaReportStudioContext) As SilaCapturedFinancialRead
+    Friend Shared Function Begin(ByVal context As VelratoReportStudioContext) As SilaCapturedFinancialRead
         Return New SilaCapturedFinancialRead(context)
     End Function
 
-    Friend Shared Function IsForContext(ByVal context As SilaReportStudioContext) As Boolean
+    Friend Shared Function IsForContext(ByVal context As VelratoReportStudioContext) As Boolean
         ' Only a read that is active on the current thread, for this exact context object and not
         ' yet completed, qualifies.
         Return active IsNot Nothing AndAlso ReferenceEquals(active.context, context) AndAlso
@@ -115,7 +115,7 @@ Friend NotInheritable Class SilaCapturedFinancialRead
         End Get
     End Property
 
-    Friend Shared Function InventoryMovementSource(context As SilaReportStudioContext) As String
+    Friend Shared Function InventoryMovementSource(context As VelratoReportStudioContext) As String
         If Not IsForContext(context) Then Throw New InvalidOperationException("A matching captured inventory read is required.")
         Try
             Return SilaInventoryEffectiveMovementProjection.ReadSource(active.connection, active.transaction)
@@ -139,7 +139,7 @@ Friend NotInheritable Class SilaCapturedFinancialRead
     Private Sub CheckSource(ByVal source As String)
         If disposed OrElse Threading.Thread.CurrentThread.ManagedThreadId <> threadID Then Throw New InvalidOperationException("Financial read thread changed.")
         If Not String.IsNullOrWhiteSpace(source) AndAlso
-           Not SilaReportStudioContext.SameCompany(source, context.Source) Then
+           Not VelratoReportStudioContext.SameCompany(source, context.Source) Then
             failed = New UnauthorizedAccessException("التقرير حاول قراءة شركة غير الشركة الملتقطة.")
             Throw failed
         End If

@@ -792,7 +792,7 @@ Public NotInheritable Class MedicalServiceExecutionService
     Friend Shared Function AddAudioRecording(
         context As MedicalServiceContext,
         entry As SilaArchiveEntry,
-        draft As SilaAudioDraft,
+        draft As VelratoAudioDraft,
         access As Action(Of SqlConnection, SqlTransaction)) As Long
 
         ' The draft must point at this same service and bill. Both its declared limit and the file

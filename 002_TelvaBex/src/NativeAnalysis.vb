@@ -9,7 +9,7 @@ Friend NotInheritable Class SilaNativeJournalAnalysis
     Private Sub New()
     End Sub
 
-    Friend Shared Function Read(context As SilaReportStudioContext, fromDate As Date, toDate As Date, account As Long, cost As Long, project As Long, branch As Long, currency As Long, cancellation As Threading.CancellationToken) As DataTable
+    Friend Shared Function Read(context As VelratoReportStudioContext, fromDate As Date, toDate As Date, account As Long, cost As Long, project As Long, branch As Long, currency As Long, cancellation As Threading.CancellationToken) As DataTable
         ' Year 9999 is refused so DATEADD(day,1,@to) in the queries cannot go past the last
         ' date SQL Server accepts.
         If fromDate.Date > toDate.Date OrElse toDate.Year = 9999 OrElse account < 0 OrElse cost < 0 OrElse project < 0 OrElse branch < 0 OrElse currency < 0 Then
@@ -145,7 +145,7 @@ Friend NotInheritable Class SilaNativeJournalAnalysis
         Return table
     End Function
 
-    Friend Shared Function DemandPrivacySession(context As SilaReportStudioContext) As Integer
+    Friend Shared Function DemandPrivacySession(context As VelratoReportStudioContext) As Integer
         ' Returns -1, meaning no privacy filter, when the classification column is absent,
         ' classification is not enabled, or the connection carries none of the privacy session
         ' markers. Read applies document-level filtering only when the result is 0 or higher.
@@ -172,7 +172,7 @@ Friend NotInheritable Class SilaNativeAccountingAnalysis
     Private Sub New()
     End Sub
 
-    Friend Shared Function CostCenters(context As SilaReportStudioContext, fromDate As Date, toDate As Date, selectedCenters As IEnumerable(Of Long), project As Long, branch As Long, cancellation As Threading.CancellationToken,
+    Friend Shared Function CostCenters(context As VelratoReportStudioContext, fromDate As Date, toDate As Date, selectedCenters As IEnumerable(Of Long), project As Long, branch As Long, cancellation As Threading.CancellationToken,
                                         logContext As SilaAiLogContext) As DataTable
         Dim selected = If(selectedCenters, Enumerable.Empty(Of Long)()).Distinct().ToList()
         If selected.Any(Function(id) id <= 0) Then Throw New ArgumentException("اختر مركز تكلفة محددًا.")
@@ -242,14 +242,14 @@ Friend NotInheritable Class SilaNativeFinancialStatementsRead
     Private Sub New()
     End Sub
 
-    Private Shared Sub DemandAccess(context As SilaReportStudioContext)
+    Private Shared Sub DemandAccess(context As VelratoReportStudioContext)
         SilaReportStudioService.DemandCurrentAuthority(context)
         If Not context.ReportAllowed("BarFinancialStatements") OrElse Not SilaModuleAccessService.ScopeAvailable("FinancialSheets") OrElse Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
             Throw New UnauthorizedAccessException("لا توجد صلاحية أو ترخيص القوائم المالية والمبالغ.")
         End If
     End Sub
 
-    Friend Shared Function Periods(context As SilaReportStudioContext) As DataTable
+    Friend Shared Function Periods(context As VelratoReportStudioContext) As DataTable
         Dim table As DataTable
         Using SilaReportStudioService.EnterActor(context)
             DemandAccess(context)
@@ -262,7 +262,7 @@ Friend NotInheritable Class SilaNativeFinancialStatementsRead
         Return table
     End Function
 
-    Friend Shared Function Package(context As SilaReportStudioContext, periodID As Long, Optional selectedBranch As Long = 0) As Tuple(Of SilaFinancialStatementRequest, SilaFinancialScopedReadResult)
+    Friend Shared Function Package(context As VelratoReportStudioContext, periodID As Long, Optional selectedBranch As Long = 0) As Tuple(Of SilaFinancialStatementRequest, SilaFinancialScopedReadResult)
         If periodID <= 0 OrElse selectedBranch < 0 Then Throw New ArgumentException("الفترة أو الفرع غير صالح.")
         Dim request As SilaFinancialStatementRequest
         Dim result As SilaFinancialScopedReadResult

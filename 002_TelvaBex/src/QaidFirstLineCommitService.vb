@@ -66,7 +66,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         ' A supplied number is used as given after trimming, and its uniqueness is not checked
         ' here.
         If requested <> "" Then Return requested
-        Dim allocated = SilaDocumentNumbering.TryAllocate(connection, transaction, documentType, Nothing)
+        Dim allocated = VelratoDocumentNumbering.TryAllocate(connection, transaction, documentType, Nothing)
         If allocated IsNot Nothing Then Return allocated
         Dim previous As String
         ' UPDLOCK with HOLDLOCK keeps the lock until the transaction ends. This serializes
@@ -76,7 +76,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
             ' If no row exists, the result is an empty string.
             previous = Convert.ToString(command.ExecuteScalar()).Trim()
         End Using
-        previous = SilaDocumentNumbering.LastSkippingMarked(connection, transaction, documentType, previous, 0)
+        previous = VelratoDocumentNumbering.LastSkippingMarked(connection, transaction, documentType, previous, 0)
         Dim serial = NextSerial(previous)
         ' When there is no previous number to increment, the source document ID becomes the
         ' number.
@@ -120,12 +120,12 @@ End Class
 ''' </summary>
 Friend NotInheritable Class SilaCashSettlementProposal
     Friend Header As SilaQaidFirstLineCommitRequest
-    Friend First As SilaQaidLineDraft
+    Friend First As VelratoQaidLineDraft
     Friend Sources As DataSet
     Friend Card As Boolean
     Friend CashAccount, IncomeAccount, BaseCurrency As Long
     Friend Remaining, ExpectedBalance As Decimal
     Friend UntilExclusive As Date?
     Friend OriginalNote, OverNote, ShortNote As String
-    Friend Lines As List(Of SilaQaidLineDraft)
+    Friend Lines As List(Of VelratoQaidLineDraft)
 End Class

@@ -1,6 +1,6 @@
 Imports System.Threading
 Imports Newtonsoft.Json.Linq
-Imports TelvaBex.SilaReportDefinition
+Imports TelvaBex.VelratoReportDefinition
 
 Friend NotInheritable Class SilaReportStudioYears
 
@@ -32,8 +32,8 @@ Friend NotInheritable Class SilaReportStudioYears
     ''' </summary>
     Private NotInheritable Class YearRun
         Friend FiscalYear As Integer
-        Friend Context As SilaReportStudioContext
-        Friend Definition As SilaReportDefinition
+        Friend Context As VelratoReportStudioContext
+        Friend Definition As VelratoReportDefinition
     End Class
 
     Friend Shared Function ParseYears(ByVal source As JObject,
@@ -136,9 +136,9 @@ Friend NotInheritable Class SilaReportStudioYears
         Return copy
     End Function
 
-    Friend Shared Function Execute(ByVal parent As SilaReportStudioContext,
+    Friend Shared Function Execute(ByVal parent As VelratoReportStudioContext,
                             ByVal provider As SilaReportDatasetProvider,
-                            ByVal executionDefinition As SilaReportDefinition,
+                            ByVal executionDefinition As VelratoReportDefinition,
                             ByVal metadata As SilaReportDatasetMetadata,
                             ByVal resolvedPeriod As KeyValuePair(Of Date, Date),
                             ByVal token As CancellationToken,
@@ -152,9 +152,9 @@ Friend NotInheritable Class SilaReportStudioYears
                 Return SilaReportProviderResult.Failed(SilaReportProviderState.Invalid,
                                                        String.Join(" | ", boundErrors))
             End If
-            Dim archives As List(Of SilaReportStudioArchives.ArchiveYear) = SilaReportStudioArchives.List(parent)
-            Dim activeYear As SilaReportStudioArchives.YearPeriod =
-                SilaReportStudioArchives.ActiveYear(parent)
+            Dim archives As List(Of VelratoReportStudioArchives.ArchiveYear) = VelratoReportStudioArchives.List(parent)
+            Dim activeYear As VelratoReportStudioArchives.YearPeriod =
+                VelratoReportStudioArchives.ActiveYear(parent)
             ' The fiscal year number comes from the active year's period, then from the year of
             ' the program's YearStartDate, and only then from today's date.
             Dim activeFiscalYear As Integer = Date.Today.Year
@@ -165,7 +165,7 @@ Friend NotInheritable Class SilaReportStudioYears
                 If programStart.HasValue Then activeFiscalYear = programStart.Value.Year
             End If
             Dim runs As New List(Of YearRun)
-            For Each archive As SilaReportStudioArchives.ArchiveYear In archives
+            For Each archive As VelratoReportStudioArchives.ArchiveYear In archives
                 If executionDefinition.AllYears OrElse executionDefinition.Years.Contains(archive.FiscalYear) Then
                     Dim archiveFrom As Date = archive.PeriodFrom
                     Dim archiveTo As Date = archive.PeriodTo
@@ -176,7 +176,7 @@ Friend NotInheritable Class SilaReportStudioYears
                     If requestedFrom.HasValue AndAlso requestedFrom.Value > archiveFrom Then archiveFrom = requestedFrom.Value
                     If requestedTo.HasValue AndAlso requestedTo.Value < archiveTo Then archiveTo = requestedTo.Value
                     If archiveFrom <= archiveTo Then
-                        Dim captured As SilaReportStudioContext = SilaReportStudioArchives.CaptureArchive(parent, archive)
+                        Dim captured As VelratoReportStudioContext = VelratoReportStudioArchives.CaptureArchive(parent, archive)
                         ' One denied archive fails the whole report rather than returning the
                         ' other years.
                         If Not captured.CaptureValid Then
@@ -211,7 +211,7 @@ Friend NotInheritable Class SilaReportStudioYears
             Dim covered As New List(Of Integer)
             For Each run As YearRun In runs.OrderBy(Function(r) r.FiscalYear)
                 token.ThrowIfCancellationRequested()
-                Dim runDefinition As SilaReportDefinition = run.Definition
+                Dim runDefinition As VelratoReportDefinition = run.Definition
                 ' With more than one year, each year's closing journal and every opening journal
                 ' except the earliest year's are dropped, so that balances carried between years
                 ' are counted once. The definition is cloned first because the current year's run
@@ -298,7 +298,7 @@ Friend NotInheritable Class SilaReportStudioYears
 
     Private Shared Function PeriodReaches(ByVal requestedFrom As Date?,
                                    ByVal requestedTo As Date?,
-                                   ByVal active As SilaReportStudioArchives.YearPeriod) As Boolean
+                                   ByVal active As VelratoReportStudioArchives.YearPeriod) As Boolean
         If active Is Nothing OrElse Not active.PeriodFrom.HasValue OrElse Not active.PeriodTo.HasValue Then
             Return False
         End If
@@ -307,7 +307,7 @@ Friend NotInheritable Class SilaReportStudioYears
         Return True
     End Function
 
-    Private Shared Function ProgramYearStart(ByVal ctx As SilaReportStudioContext) As Date?
+    Private Shared Function ProgramYearStart(ByVal ctx As VelratoReportStudioContext) As Date?
         If ctx Is Nothing OrElse ctx.ProgramSnapshot Is Nothing OrElse ctx.ProgramSnapshot.Rows.Count = 0 Then
             Return Nothing
         End If
@@ -321,10 +321,10 @@ Friend NotInheritable Class SilaReportStudioYears
         End Try
     End Function
 
-    Friend Shared Function ClippedDefinition(ByVal base As SilaReportDefinition,
+    Friend Shared Function ClippedDefinition(ByVal base As VelratoReportDefinition,
                                       ByVal fromValue As Date,
-                                      ByVal toValue As Date) As SilaReportDefinition
-        Dim result As SilaReportDefinition = CloneDefinition(base)
+                                      ByVal toValue As Date) As VelratoReportDefinition
+        Dim result As VelratoReportDefinition = CloneDefinition(base)
         ' Any existing date_from and date_to are overwritten as invariant yyyy-MM-dd text.
         result.Params("date_from") = fromValue.ToString("yyyy-MM-dd",
                                                         Globalization.CultureInfo.InvariantCulture)
@@ -333,8 +333,8 @@ Friend NotInheritable Class SilaReportStudioYears
         Return result
     End Function
 
-    Friend Shared Function CloneDefinition(ByVal base As SilaReportDefinition) As SilaReportDefinition
-        Dim result As New SilaReportDefinition With {
+    Friend Shared Function CloneDefinition(ByVal base As VelratoReportDefinition) As VelratoReportDefinition
+        Dim result As New VelratoReportDefinition With {
             .V = base.V,
             .Title = base.Title,
             .SourceKind = base.SourceKind,

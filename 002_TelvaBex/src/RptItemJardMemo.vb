@@ -17,7 +17,7 @@ Partial Public Class RptItemJardMemo
     End Sub
 
     ''' <summary>Projects rows + header into the template and computes per-mode cells.</summary>
-    Public Sub Bind(ByVal rows As DataTable, ByVal header As SilaItemJardMemoPrintHeader,
+    Public Sub Bind(ByVal rows As DataTable, ByVal header As VelratoItemJardMemoPrintHeader,
                     ByVal mode As SilaItemJardMemoPrintMode, ByVal showMoney As Boolean,
                     ByVal groupByCategory As Boolean)
         ' Both arguments are checked before any report state changes.

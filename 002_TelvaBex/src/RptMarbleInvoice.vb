@@ -10,9 +10,9 @@ Partial Public Class RptMarbleInvoice
     ''' Profit figures may only be passed for the internal worker-pay print when the user may see
     ''' wages; any other combination throws before the report is touched.
     ''' </summary>
-    Public Sub Bind(source As DataTable, header As VelratoMarbleReportHeader, mode As VelratoMarblePrintMode, canViewWorkerWages As Boolean, Optional profit As VelratoMarbleProfit = Nothing)
+    Public Sub Bind(source As DataTable, header As VelratoMarbleReportHeader, mode As SilaMarblePrintMode, canViewWorkerWages As Boolean, Optional profit As VelratoMarbleProfit = Nothing)
         If profit IsNot Nothing Then
-            If mode <> VelratoMarblePrintMode.InternalWorkerPay OrElse Not canViewWorkerWages Then
+            If mode <> SilaMarblePrintMode.InternalWorkerPay OrElse Not canViewWorkerWages Then
                 Throw New InvalidOperationException("أرباح النشاط تُطبع في كشف التشغيل الداخلي فقط.")
             End If
         End If
@@ -33,17 +33,17 @@ Partial Public Class RptMarbleInvoice
         Dim printed As DataTable = VelratoMarbleReportProjection.CreateSafeTable(source, mode, canViewWorkerWages)
         ' The sketch work order matches none of these mode checks, so it shows no detail, summary
         ' or header section.
-        Dim showCommerce As Boolean = mode = VelratoMarblePrintMode.CustomerInvoice OrElse mode = VelratoMarblePrintMode.ServicesInvoice
+        Dim showCommerce As Boolean = mode = SilaMarblePrintMode.CustomerInvoice OrElse mode = SilaMarblePrintMode.ServicesInvoice
         Me.DataSource = printed
         Me.DataMember = String.Empty
         SetNamedBandVisibility("CommerceDetail", showCommerce)
-        SetNamedBandVisibility("OperationDetail", mode = VelratoMarblePrintMode.OperationTicket)
-        SetNamedBandVisibility("WorkerPayDetail", mode = VelratoMarblePrintMode.InternalWorkerPay)
+        SetNamedBandVisibility("OperationDetail", mode = SilaMarblePrintMode.OperationTicket)
+        SetNamedBandVisibility("WorkerPayDetail", mode = SilaMarblePrintMode.InternalWorkerPay)
         SetNamedBandVisibility("CommerceSummary", showCommerce)
-        SetNamedBandVisibility("WorkerSummary", mode = VelratoMarblePrintMode.InternalWorkerPay)
+        SetNamedBandVisibility("WorkerSummary", mode = SilaMarblePrintMode.InternalWorkerPay)
         SetNamedControlVisibility("CommerceHeader", showCommerce)
-        SetNamedControlVisibility("OperationHeader", mode = VelratoMarblePrintMode.OperationTicket)
-        SetNamedControlVisibility("WorkerHeader", mode = VelratoMarblePrintMode.InternalWorkerPay)
+        SetNamedControlVisibility("OperationHeader", mode = SilaMarblePrintMode.OperationTicket)
+        SetNamedControlVisibility("WorkerHeader", mode = SilaMarblePrintMode.InternalWorkerPay)
         ' A DBNull edge value converts to an empty string and counts as empty. The projected table
         ' must contain an "Edges" column, or the row indexer throws.
         SetNamedControlVisibility("EdgeLegend", printed.Rows.Cast(Of DataRow)().Any(Function(printedRow) Convert.ToString(printedRow("Edges")).Length > 0))
@@ -135,13 +135,13 @@ Partial Public Class RptMarbleInvoice
         parameter.Value = value
     End Sub
 
-    Public Shared Function ModeCaption(mode As VelratoMarblePrintMode) As String
+    Public Shared Function ModeCaption(mode As SilaMarblePrintMode) As String
         Select Case mode
-            Case VelratoMarblePrintMode.CustomerInvoice : Return "فاتورة الرخام والمصنعيات"
-            Case VelratoMarblePrintMode.ServicesInvoice : Return "فاتورة المصنعيات"
-            Case VelratoMarblePrintMode.OperationTicket : Return "ورقة تشغيل الرخام"
-            Case VelratoMarblePrintMode.InternalWorkerPay : Return "تقرير ربح الفاتورة"
-            Case VelratoMarblePrintMode.SketchWorkOrder : Return "أمر التشغيل"
+            Case SilaMarblePrintMode.CustomerInvoice : Return "فاتورة الرخام والمصنعيات"
+            Case SilaMarblePrintMode.ServicesInvoice : Return "فاتورة المصنعيات"
+            Case SilaMarblePrintMode.OperationTicket : Return "ورقة تشغيل الرخام"
+            Case SilaMarblePrintMode.InternalWorkerPay : Return "تقرير ربح الفاتورة"
+            Case SilaMarblePrintMode.SketchWorkOrder : Return "أمر التشغيل"
             ' Any mode not listed throws, and Bind reaches this only after the data is bound.
             Case Else : Throw New ArgumentOutOfRangeException(NameOf(mode))
         End Select
@@ -151,12 +151,12 @@ Partial Public Class RptMarbleInvoice
     ''' The returned key includes the enum member name, so renaming a mode changes its key. Modes
     ''' not named here, such as the services invoice, get the V2 prefix.
     ''' </summary>
-    Public Shared Function LayoutKey(mode As VelratoMarblePrintMode) As String
-        If mode = VelratoMarblePrintMode.SketchWorkOrder Then
+    Public Shared Function LayoutKey(mode As SilaMarblePrintMode) As String
+        If mode = SilaMarblePrintMode.SketchWorkOrder Then
             Return "RptMarbleWorkOrderSketchV2"
-        ElseIf mode = VelratoMarblePrintMode.CustomerInvoice OrElse mode = VelratoMarblePrintMode.InternalWorkerPay Then
+        ElseIf mode = SilaMarblePrintMode.CustomerInvoice OrElse mode = SilaMarblePrintMode.InternalWorkerPay Then
             Return "RptMarbleInvoiceV4_" & mode.ToString()
-        ElseIf mode = VelratoMarblePrintMode.OperationTicket Then
+        ElseIf mode = SilaMarblePrintMode.OperationTicket Then
             Return "RptMarbleInvoiceV3_" & mode.ToString()
         Else
             Return "RptMarbleInvoiceV2_" & mode.ToString()

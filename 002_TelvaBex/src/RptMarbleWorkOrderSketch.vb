@@ -17,7 +17,7 @@ Public Class RptMarbleWorkOrderSketch
         Dim printable As DataTable =
             VelratoMarbleReportProjection.CreateSafeTable(
                 source,
-                VelratoMarblePrintMode.SketchWorkOrder,
+                SilaMarblePrintMode.SketchWorkOrder,
                 False)
 
         DataSource = printable
@@ -30,7 +30,7 @@ Public Class RptMarbleWorkOrderSketch
             printable.Rows.Cast(Of DataRow)().Any(
                 Function(printed As DataRow) Convert.ToString(printed("Edges")).Length > 0))
 
-        SetReportParameter("ReportTitle", RptMarbleInvoice.ModeCaption(VelratoMarblePrintMode.SketchWorkOrder))
+        SetReportParameter("ReportTitle", RptMarbleInvoice.ModeCaption(SilaMarblePrintMode.SketchWorkOrder))
         SetReportParameter("FatoraTitel", header.CompanyName)
         SetReportParameter("FatoraSubTitel", header.CompanySubTitle)
         SetReportParameter("Adress", header.CompanyAddress)
@@ -46,7 +46,7 @@ Public Class RptMarbleWorkOrderSketch
         ' Summary is built from the raw source, not the projected table.
         VelratoMarbleSummaryLayout.Apply(
             Me,
-            VelratoMarbleSummaryBuilder.Build(source, VelratoMarblePrintMode.SketchWorkOrder, False),
+            VelratoMarbleSummaryBuilder.Build(source, SilaMarblePrintMode.SketchWorkOrder, False),
             Nothing)
 
         Dim logoPicture As DevExpress.XtraReports.UI.XRPictureBox =
@@ -123,7 +123,7 @@ Public Class RptMarbleWorkOrderSketch
 
     Public Shared Function LayoutKey() As String
 
-        Return RptMarbleInvoice.LayoutKey(VelratoMarblePrintMode.SketchWorkOrder)
+        Return RptMarbleInvoice.LayoutKey(SilaMarblePrintMode.SketchWorkOrder)
 
     End Function
 

@@ -2,14 +2,14 @@ Imports System.Globalization
 Imports Newtonsoft.Json.Linq
 
 Public NotInheritable Class SilaReportDefinitionResult
-    Public Property Definition As SilaReportDefinition
+    Public Property Definition As VelratoReportDefinition
     Public Property Errors As List(Of String) = New List(Of String)()
     Public Property Ok As Boolean
 
     ''' <summary>
     ''' The given list becomes Errors as passed, not a copy.
     ''' </summary>
-    Public Shared Function Fail(d As SilaReportDefinition, errors As List(Of String)) As SilaReportDefinitionResult
+    Public Shared Function Fail(d As VelratoReportDefinition, errors As List(Of String)) As SilaReportDefinitionResult
         Return New SilaReportDefinitionResult() With {.Definition = d, .Errors = errors, .Ok = False}
     End Function
 End Class
@@ -55,8 +55,8 @@ End Class
 Friend MustInherit Class SilaReportDatasetProvider
     Public MustOverride ReadOnly Property Id As String
     Public MustOverride ReadOnly Property ReportFlag As String
-    Public MustOverride Function Describe(ctx As SilaReportStudioContext) As SilaReportDatasetMetadata
-    Public MustOverride Function Load(ctx As SilaReportStudioContext, definition As SilaReportDefinition, resolvedPeriod As KeyValuePair(Of Date, Date), token As System.Threading.CancellationToken, errors As List(Of String)) As SilaReportProviderResult
+    Public MustOverride Function Describe(ctx As VelratoReportStudioContext) As SilaReportDatasetMetadata
+    Public MustOverride Function Load(ctx As VelratoReportStudioContext, definition As VelratoReportDefinition, resolvedPeriod As KeyValuePair(Of Date, Date), token As System.Threading.CancellationToken, errors As List(Of String)) As SilaReportProviderResult
 
     Protected Sub New()
     End Sub
@@ -76,7 +76,7 @@ Friend NotInheritable Class SilaReportStudioPolicy
     Private Sub New()
     End Sub
 
-    Friend Shared Function Fields(definition As SilaReportDefinition, metadata As SilaReportDatasetMetadata, errors As List(Of String)) As Dictionary(Of String, SilaReportFieldMetadata)
+    Friend Shared Function Fields(definition As VelratoReportDefinition, metadata As SilaReportDatasetMetadata, errors As List(Of String)) As Dictionary(Of String, SilaReportFieldMetadata)
         Dim result As New Dictionary(Of String, SilaReportFieldMetadata)(StringComparer.Ordinal)
         ' Measures are added after dimensions, so a measure with the same key replaces the
         ' dimension.
@@ -101,7 +101,7 @@ Friend NotInheritable Class SilaReportStudioPolicy
         Return result
     End Function
 
-    Friend Shared Function ExpressionPolicy(expression As SilaReportExpression, fields As Dictionary(Of String, SilaReportFieldMetadata), errors As List(Of String)) As ValuePolicy
+    Friend Shared Function ExpressionPolicy(expression As VelratoReportExpression, fields As Dictionary(Of String, SilaReportFieldMetadata), errors As List(Of String)) As ValuePolicy
         If TypeOf expression Is SilaReportLiteralExpression Then
             Return New ValuePolicy() With {.Additive = True}
         End If
@@ -211,7 +211,7 @@ Friend NotInheritable Class SilaReportStudioPolicy
         Return policy
     End Function
 
-    Friend Shared Function MetricPolicy(metric As SilaReportMetric, definition As SilaReportDefinition, metadata As SilaReportDatasetMetadata, errors As List(Of String)) As ValuePolicy
+    Friend Shared Function MetricPolicy(metric As SilaReportMetric, definition As VelratoReportDefinition, metadata As SilaReportDatasetMetadata, errors As List(Of String)) As ValuePolicy
         Dim fieldMap As Dictionary(Of String, SilaReportFieldMetadata) = Fields(definition, metadata, errors)
         ' A calculated column with the metric's key takes precedence over a source field of
         ' the same key.
@@ -227,7 +227,7 @@ Friend NotInheritable Class SilaReportStudioPolicy
         Return FieldPolicy(field)
     End Function
 
-    Friend Shared Function AggregateCompatible(metric As SilaReportMetric, definition As SilaReportDefinition, metadata As SilaReportDatasetMetadata, rows As IEnumerable(Of DataRow), notes As List(Of String)) As Boolean
+    Friend Shared Function AggregateCompatible(metric As SilaReportMetric, definition As VelratoReportDefinition, metadata As SilaReportDatasetMetadata, rows As IEnumerable(Of DataRow), notes As List(Of String)) As Boolean
         ' Counts don't depend on currency or unit, so they are always allowed.
         If metric.Aggregate = SilaReportAggregate.Count OrElse metric.Aggregate = SilaReportAggregate.Distinct Then
             Return True
@@ -329,12 +329,12 @@ Friend NotInheritable Class SilaReportStudioPolicy
             End If
         End If
 
-        For Each sortItem As JObject In SilaReportDefinition.ObjectsOf(json("sort"))
+        For Each sortItem As JObject In VelratoReportDefinition.ObjectsOf(json("sort"))
             ObjectKeys(sortItem, New String() {"key", "direction"}, errors)
             EnumValue(sortItem, "direction", New String() {"asc", "desc"}, errors)
         Next
 
-        For Each column As JObject In SilaReportDefinition.ObjectsOf(json("columns"))
+        For Each column As JObject In VelratoReportDefinition.ObjectsOf(json("columns"))
             ObjectKeys(column, New String() {"key", "caption", "visible", "format", "expression", "bucket"}, errors)
             If column("visible") IsNot Nothing AndAlso column("visible").Type <> JTokenType.Boolean Then
                 errors.Add("visible يجب أن يكون منطقيًا.")
@@ -342,12 +342,12 @@ Friend NotInheritable Class SilaReportStudioPolicy
             EnumValue(column, "bucket", New String() {"day", "week", "month", "quarter", "year"}, errors)
         Next
 
-        For Each metric As JObject In SilaReportDefinition.ObjectsOf(json("metrics"))
+        For Each metric As JObject In VelratoReportDefinition.ObjectsOf(json("metrics"))
             ObjectKeys(metric, New String() {"key", "caption", "aggregate", "weight_key"}, errors)
         Next
 
         ' Filters and having clauses share the same allowed keys.
-        For Each filter As JObject In SilaReportDefinition.ObjectsOf(json("filters")).Concat(SilaReportDefinition.ObjectsOf(json("having")))
+        For Each filter As JObject In VelratoReportDefinition.ObjectsOf(json("filters")).Concat(VelratoReportDefinition.ObjectsOf(json("having")))
             ObjectKeys(filter, New String() {"key", "op", "value", "value2", "values"}, errors)
         Next
     End Sub

@@ -16,8 +16,8 @@ Module SMS_Sender
     ''' Rows are read in view order, so filtering and sorting in the grid decide who gets a message.
     ''' Group rows are skipped.
     ''' </summary>
-    Public Function BuildMelsavelSMSRowsFromGridView(GV As GridView) As List(Of SilaSmsDebtRow)
-        Dim Rows As New List(Of SilaSmsDebtRow)
+    Public Function BuildMelsavelSMSRowsFromGridView(GV As GridView) As List(Of VelratoSmsDebtRow)
+        Dim Rows As New List(Of VelratoSmsDebtRow)
 
         If GV Is Nothing Then Return Rows
 
@@ -33,7 +33,7 @@ Module SMS_Sender
             Dim CurrName As String = GetGridCellText(GV, RowHandle, "colCurrName")
             Dim MobileNo As String = CleanLibyaMobileNo(GetGridCellText(GV, RowHandle, "colMobileNo"))
 
-            Rows.Add(New SilaSmsDebtRow() With {
+            Rows.Add(New VelratoSmsDebtRow() With {
                 .SMS_TreeName = TreeName,
                 .SMS_TreeMelsavel = TreeMelsavel,
                 .SMS_MobileNo = MobileNo,
@@ -55,7 +55,7 @@ Module SMS_Sender
     ''' typed. A blank template falls back to the fixed message, so keep
     ''' BuildDefaultMelsavelSmsTemplate and BuildMelsavelSmsMessage producing the same layout.
     ''' </summary>
-    Public Function BuildMelsavelSmsTemplateMessage(row As SilaSmsDebtRow, template As String, Optional companyTitle As String = "") As String
+    Public Function BuildMelsavelSmsTemplateMessage(row As VelratoSmsDebtRow, template As String, Optional companyTitle As String = "") As String
         If row Is Nothing Then Return ""
 
         Dim usedTemplate As String = (If(template, "")).Trim
@@ -104,7 +104,7 @@ Module SMS_Sender
         Return IsValidLibyaMobileNo(MobileNo)
     End Function
 
-    Public Function BuildMelsavelSmsMessage(row As SilaSmsDebtRow, Optional companyTitle As String = "") As String
+    Public Function BuildMelsavelSmsMessage(row As VelratoSmsDebtRow, Optional companyTitle As String = "") As String
         If row Is Nothing Then Return ""
 
         Dim usedCompanyTitle As String = (If(companyTitle, "")).Trim
@@ -162,7 +162,7 @@ Module SMS_Sender
         End Try
     End Function
 
-    Private Sub SaveAndOpenSmsLog(SentCount As Integer, SkipCount As Integer, ErrorCount As Integer, LogRows As List(Of SilaSmsSendLogRow))
+    Private Sub SaveAndOpenSmsLog(SentCount As Integer, SkipCount As Integer, ErrorCount As Integer, LogRows As List(Of VelratoSmsSendLogRow))
         Try
             Dim FolderPath As String = Path.Combine(Path.GetTempPath(), "TelvaBex", "SmsReports")
             If Not Directory.Exists(FolderPath) Then Directory.CreateDirectory(FolderPath)
@@ -170,7 +170,7 @@ Module SMS_Sender
             ' The file name is fixed, so each run overwrites the previous report.
             Dim FilePath As String = Path.Combine(FolderPath, "SMS_Report.html")
             Dim Body As New StringBuilder()
-            For Each Item As SilaSmsSendLogRow In LogRows
+            For Each Item As VelratoSmsSendLogRow In LogRows
                 Dim rowClass As String = If(Item.IsSuccess, "ok", "bad")
                 Body.AppendLine("<tr class='" & rowClass & "'>")
                 Body.AppendLine("<td>" & HtmlText(Item.StatusText) & "</td>")
@@ -292,7 +292,7 @@ Module SMS_Sender
         Await SendMelsavelSMSRowsWithUiAsync(BuildMelsavelSMSRowsFromGridView(GV))
     End Function
 
-    Public Async Function SendMelsavelSMSRowsWithUiAsync(rows As IEnumerable(Of SilaSmsDebtRow)) As Task
+    Public Async Function SendMelsavelSMSRowsWithUiAsync(rows As IEnumerable(Of VelratoSmsDebtRow)) As Task
         Try
             Dim FailureMessage As String = ""
             ' Settings are checked before anything is sent, so a bad configuration sends nothing
@@ -302,7 +302,7 @@ Module SMS_Sender
                 Return
             End If
 
-            Dim DebtRows As List(Of SilaSmsDebtRow) = (If(rows, New List(Of SilaSmsDebtRow)())).Where(Function(item) item IsNot Nothing).ToList
+            Dim DebtRows As List(Of VelratoSmsDebtRow) = (If(rows, New List(Of VelratoSmsDebtRow)())).Where(Function(item) item IsNot Nothing).ToList
 
             If DebtRows.Count = 0 Then
                 XtraMessageBox.Show("لا توجد بيانات للإرسال", "إرسال الرسائل", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -311,7 +311,7 @@ Module SMS_Sender
 
             ' The send loop resumes off the UI thread, but this await has no ConfigureAwait, so
             ' the message boxes below run back on the UI context.
-            Dim Result As SilaSmsSendResult = Await SendMelsavelSMSRowsAsync(DebtRows)
+            Dim Result As VelratoSmsSendResult = Await SendMelsavelSMSRowsAsync(DebtRows)
             ' The report is written and opened before the summary box, which blocks until
             ' dismissed.
             SaveAndOpenSmsLog(Result.SentCount, Result.SkipCount, Result.ErrorCount, Result.LogRows)
@@ -336,8 +336,8 @@ Module SMS_Sender
         End Try
     End Function
 
-    Public Async Function SendMelsavelSMSRowsAsync(rows As IEnumerable(Of SilaSmsDebtRow)) As Task(Of SilaSmsSendResult)
-        Dim Result As New SilaSmsSendResult()
+    Public Async Function SendMelsavelSMSRowsAsync(rows As IEnumerable(Of VelratoSmsDebtRow)) As Task(Of VelratoSmsSendResult)
+        Dim Result As New VelratoSmsSendResult()
 
         If rows Is Nothing Then Return Result
 
@@ -348,13 +348,13 @@ Module SMS_Sender
         Dim CallerID As String = Convert.ToString(ProgDr("SMSCallerID")).Trim
         Dim CompanyTitle As String = Convert.ToString(SilaReadOnlyDataLoader.GetCachedScalar("TblInfo.Titel", "SELECT Titel FROM TblInfo", 30))
 
-        Dim DebtRows As List(Of SilaSmsDebtRow) = (If(rows, New List(Of SilaSmsDebtRow)())).Where(Function(item) item IsNot Nothing).ToList
+        Dim DebtRows As List(Of VelratoSmsDebtRow) = (If(rows, New List(Of VelratoSmsDebtRow)())).Where(Function(item) item IsNot Nothing).ToList
         Result.TotalCount = DebtRows.Count
 
         ' Rows are sent one after another on a single background task. Only that task touches
         ' Result, so the counters are never written concurrently.
         Await Task.Run(Sub()
-                           For Each Debt As SilaSmsDebtRow In DebtRows
+                           For Each Debt As VelratoSmsDebtRow In DebtRows
                                ' Numbers are cleaned again because callers can pass rows that
                                ' didn't come from the grid.
                                Dim ToUser As String = CleanLibyaMobileNo(Debt.SMS_MobileNo)
@@ -363,7 +363,7 @@ Module SMS_Sender
                                    ' Every non-null row ends up in exactly one of skip, sent or
                                    ' error, so the three counts always add up to TotalCount.
                                    Result.SkipCount += 1
-                                   Result.LogRows.Add(New SilaSmsSendLogRow() With {
+                                   Result.LogRows.Add(New VelratoSmsSendLogRow() With {
                                        .StatusText = "لم يتم الإرسال",
                                        .TreeName = Debt.SMS_TreeName,
                                        .MobileNo = ToUser,
@@ -376,7 +376,7 @@ Module SMS_Sender
                                ' A non-blank custom message replaces the built reminder text.
                                Dim MessageContent As String = Convert.ToString(Debt.SMS_CustomMessage).Trim
                                If MessageContent = "" Then
-                                   MessageContent = BuildMelsavelSmsMessage(New SilaSmsDebtRow() With {
+                                   MessageContent = BuildMelsavelSmsMessage(New VelratoSmsDebtRow() With {
                                        .SMS_TreeName = Debt.SMS_TreeName,
                                        .SMS_TreeMelsavel = Debt.SMS_TreeMelsavel,
                                        .SMS_MobileNo = ToUser,
@@ -388,7 +388,7 @@ Module SMS_Sender
 
                                If IsSuccessfulSmsResponse(Response) Then
                                    Result.SentCount += 1
-                                   Result.LogRows.Add(New SilaSmsSendLogRow() With {
+                                   Result.LogRows.Add(New VelratoSmsSendLogRow() With {
                                        .StatusText = "تم الإرسال",
                                        .TreeName = Debt.SMS_TreeName,
                                        .MobileNo = ToUser,
@@ -397,7 +397,7 @@ Module SMS_Sender
                                    })
                                Else
                                    Result.ErrorCount += 1
-                                   Result.LogRows.Add(New SilaSmsSendLogRow() With {
+                                   Result.LogRows.Add(New VelratoSmsSendLogRow() With {
                                        .StatusText = "خطأ إرسال",
                                        .TreeName = Debt.SMS_TreeName,
                                        .MobileNo = ToUser,

@@ -16,7 +16,7 @@ Public NotInheritable Class SilaBranchReplayPayloads
     Private Sub New()
     End Sub
 
-    Public Shared Function BuildPartyCreate(model As SilaBranchPartyCreate) As String
+    Public Shared Function BuildPartyCreate(model As VelratoBranchPartyCreate) As String
         '*** Volatile Replay buffer: build the rigid party.create body.
         '    A supplied id reuses an existing party; otherwise the new card
         '    rides along as `party`.
@@ -43,7 +43,7 @@ Public NotInheritable Class SilaBranchReplayPayloads
     '*** Volatile Replay buffer: build the rigid account create body
     '    (canonical form); the card is created under its account_kind,
     '    customer when none is given.
-    Public Shared Function BuildAccountCreate(model As SilaBranchAccountCreate) As String
+    Public Shared Function BuildAccountCreate(model As VelratoBranchAccountCreate) As String
         Dim body As New JObject() From {{"version", "1"}}
         ' A blank or whitespace-only kind also falls back to "customer"; a given kind is sent
         ' untrimmed.
@@ -98,7 +98,7 @@ Public NotInheritable Class SilaBranchReplayPayloads
         Return New JValue(Convert.ToString(value, CultureInfo.InvariantCulture))
     End Function
 
-    Private Shared Function ChangeList(changes As IEnumerable(Of SilaBranchFieldChange)) As JArray
+    Private Shared Function ChangeList(changes As IEnumerable(Of VelratoBranchFieldChange)) As JArray
         '*** Volatile Replay buffer: serialize additive {field, old, new}
         '    changes.
         Dim arr As New JArray()
@@ -113,7 +113,7 @@ Public NotInheritable Class SilaBranchReplayPayloads
         Return arr
     End Function
 
-    Public Shared Function TransferBody(model As SilaBranchTransferCapture,
+    Public Shared Function TransferBody(model As VelratoBranchTransferCapture,
                                         withOffline As Boolean) As JObject
         '*** Volatile Replay buffer: the rigid receipt.transfer body; with
         '    withOffline off the offline keys stay out.
@@ -167,18 +167,18 @@ Public NotInheritable Class SilaBranchReplayPayloads
         Return body
     End Function
 
-    Public Shared Function BuildTransfer(model As SilaBranchTransferCapture) As String
+    Public Shared Function BuildTransfer(model As VelratoBranchTransferCapture) As String
         '*** Volatile Replay buffer: build the rigid receipt.transfer body
         '    (canonical form).
         Return SilaOfflineCanonicalJson.Write(TransferBody(model, True))
     End Function
 
-    Public Shared Function BuildTransferOnline(model As SilaBranchTransferCapture) As String
+    Public Shared Function BuildTransferOnline(model As VelratoBranchTransferCapture) As String
         '*** Volatile Replay buffer: the transfer body without offline keys.
         Return SilaOfflineCanonicalJson.Write(TransferBody(model, False))
     End Function
 
-    Public Shared Function CurrencyBody(model As SilaBranchCurrencyCapture,
+    Public Shared Function CurrencyBody(model As VelratoBranchCurrencyCapture,
                                         withOffline As Boolean) As JObject
         '*** Volatile Replay buffer: the rigid currency-kind body; with
         '    withOffline off the offline keys stay out.
@@ -230,7 +230,7 @@ Public NotInheritable Class SilaBranchReplayPayloads
         Return body
     End Function
 
-    Private Shared Sub SideBody(body As JObject, name As String, side As SilaBranchCurrencySide)
+    Private Shared Sub SideBody(body As JObject, name As String, side As VelratoBranchCurrencySide)
         '*** Volatile Replay buffer: one debit/credit side of the currency
         '    body.
         Dim s As New JObject()
@@ -244,18 +244,18 @@ Public NotInheritable Class SilaBranchReplayPayloads
         body(name) = s
     End Sub
 
-    Public Shared Function BuildCurrency(model As SilaBranchCurrencyCapture) As String
+    Public Shared Function BuildCurrency(model As VelratoBranchCurrencyCapture) As String
         '*** Volatile Replay buffer: build the rigid currency-kind body
         '    (canonical form).
         Return SilaOfflineCanonicalJson.Write(CurrencyBody(model, True))
     End Function
 
-    Public Shared Function BuildCurrencyOnline(model As SilaBranchCurrencyCapture) As String
+    Public Shared Function BuildCurrencyOnline(model As VelratoBranchCurrencyCapture) As String
         '*** Volatile Replay buffer: the currency body without offline keys.
         Return SilaOfflineCanonicalJson.Write(CurrencyBody(model, False))
     End Function
 
-    Public Shared Function AccountEditBody(model As SilaBranchCardEdit) As JObject
+    Public Shared Function AccountEditBody(model As VelratoBranchCardEdit) As JObject
         '*** Volatile Replay buffer: the rigid account.update body.
         Dim body As New JObject() From {
             {"version", "1"},
@@ -269,13 +269,13 @@ Public NotInheritable Class SilaBranchReplayPayloads
         Return body
     End Function
 
-    Public Shared Function BuildAccountEdit(model As SilaBranchCardEdit) As String
+    Public Shared Function BuildAccountEdit(model As VelratoBranchCardEdit) As String
         '*** Volatile Replay buffer: build the rigid account.update body
         '    (canonical form).
         Return SilaOfflineCanonicalJson.Write(AccountEditBody(model))
     End Function
 
-    Public Shared Function ItemEditBody(model As SilaBranchCardEdit) As JObject
+    Public Shared Function ItemEditBody(model As VelratoBranchCardEdit) As JObject
         '*** Volatile Replay buffer: the rigid item.update body; units and
         '    barcodes ride as sub-lists of add/change operations.
         Dim body As New JObject() From {
@@ -327,7 +327,7 @@ Public NotInheritable Class SilaBranchReplayPayloads
         Return body
     End Function
 
-    Public Shared Function BuildItemEdit(model As SilaBranchCardEdit) As String
+    Public Shared Function BuildItemEdit(model As VelratoBranchCardEdit) As String
         '*** Volatile Replay buffer: build the rigid item.update body
         '    (canonical form).
         Return SilaOfflineCanonicalJson.Write(ItemEditBody(model))

@@ -17,7 +17,7 @@ Friend NotInheritable Class SilaOfflineDeskRetirement
     ''' <summary>
     ''' The sales that have not yet reached the server: pending, deposited or waiting.
     ''' </summary>
-    Public Shared Function UndeliveredCount(store As SilaOfflineStore) As Integer
+    Public Shared Function UndeliveredCount(store As VelratoOfflineStore) As Integer
         ' A missing or unprovisioned store counts as zero undelivered sales.
         If store Is Nothing OrElse Not store.IsProvisioned Then Return 0
 
@@ -43,7 +43,7 @@ Friend NotInheritable Class SilaOfflineDeskRetirement
         Dim companyKey As String = SilaOfflineDesk.CurrentCompanyKey()
         ' An empty folder makes IsRetired return False and MarkRetired fail.
         If String.IsNullOrEmpty(companyKey) Then Return String.Empty
-        Return Path.Combine(SilaOfflineStore.DefaultRoot(), companyKey)
+        Return Path.Combine(VelratoOfflineStore.DefaultRoot(), companyKey)
     End Function
 
     Public Shared Function MarkRetired(storeFolder As String) As Boolean
@@ -67,7 +67,7 @@ Friend NotInheritable Class SilaOfflineDeskRetirement
     ''' True while the desk must be kept: either it still holds unsent sales, or
     ''' the attempt to mark it retired failed and the drain has to go on.
     ''' </summary>
-    Public Shared Function KeepDraining(store As SilaOfflineStore) As Boolean
+    Public Shared Function KeepDraining(store As VelratoOfflineStore) As Boolean
         ' With no store, nothing can be counted, so the desk is kept.
         If store Is Nothing Then Return True
         If UndeliveredCount(store) > 0 Then Return True

@@ -180,8 +180,8 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
     ''' sensitive while amounts are not viewable, the slot stays empty and later alternatives are
     ''' not tried.
     ''' </summary>
-    Private Shared Function SelectKpiSlots(metrics As List(Of SilaWorkspaceMetric), slots As String()(), canViewAmounts As Boolean) As List(Of SilaWorkspaceMetric)
-        Dim selected As New List(Of SilaWorkspaceMetric)()
+    Private Shared Function SelectKpiSlots(metrics As List(Of VelratoWorkspaceMetric), slots As String()(), canViewAmounts As Boolean) As List(Of VelratoWorkspaceMetric)
+        Dim selected As New List(Of VelratoWorkspaceMetric)()
         If metrics Is Nothing OrElse metrics.Count = 0 OrElse slots Is Nothing Then
             Return selected
         End If
@@ -189,7 +189,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
         For Each slot As String() In slots
             For Each key As String In slot
                 Dim expectedKey As String = key
-                Dim metric As SilaWorkspaceMetric = metrics.FirstOrDefault(
+                Dim metric As VelratoWorkspaceMetric = metrics.FirstOrDefault(
                     Function(candidate) candidate IsNot Nothing AndAlso
                         String.Equals(candidate.Key, expectedKey, StringComparison.OrdinalIgnoreCase))
                 If metric IsNot Nothing Then
@@ -217,13 +217,13 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
         Return context
     End Function
 
-    Private Shared Function SelectKpis(metrics As List(Of SilaWorkspaceMetric), context As SilaWorkspaceDashboardContext, canViewAmounts As Boolean) As List(Of SilaWorkspaceMetric)
+    Private Shared Function SelectKpis(metrics As List(Of VelratoWorkspaceMetric), context As SilaWorkspaceDashboardContext, canViewAmounts As Boolean) As List(Of VelratoWorkspaceMetric)
         If metrics Is Nothing OrElse metrics.Count = 0 Then
-            Return New List(Of SilaWorkspaceMetric)()
+            Return New List(Of VelratoWorkspaceMetric)()
         End If
 
         ' Stock-document mode uses the operational tiles. Every other mode uses the invoice tiles.
-        Dim slots As String()() = If(context.Mode = SilaWorkspaceDashboardMode.StockDocuments,
+        Dim slots As String()() = If(context.Mode = VelratoWorkspaceDashboardMode.StockDocuments,
             OperationalKpiSlots,
             InvoiceKpiSlots)
         Return SelectKpiSlots(metrics, slots, canViewAmounts)
@@ -253,8 +253,8 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
         includeKpis As Boolean,
         canViewAmounts As Boolean,
         cancellationToken As CancellationToken,
-        Optional kpiContext As SilaWorkspaceDashboardContext = Nothing) As Task(Of SilaWorkspaceMyWorkResult)
-        Dim result As New SilaWorkspaceMyWorkResult()
+        Optional kpiContext As SilaWorkspaceDashboardContext = Nothing) As Task(Of VelratoWorkspaceMyWorkResult)
+        Dim result As New VelratoWorkspaceMyWorkResult()
         Dim types As Integer() = (If(documentTypes, Enumerable.Empty(Of Integer)()).
             Where(Function(value) value > 0).
             Distinct().
@@ -340,8 +340,8 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
         includeKpis As Boolean,
         canViewAmounts As Boolean,
         cancellationToken As CancellationToken,
-        Optional kpiContext As SilaWorkspaceDashboardContext = Nothing) As Task(Of SilaWorkspaceMyWorkResult)
-        Dim result As New SilaWorkspaceMyWorkResult()
+        Optional kpiContext As SilaWorkspaceDashboardContext = Nothing) As Task(Of VelratoWorkspaceMyWorkResult)
+        Dim result As New VelratoWorkspaceMyWorkResult()
         Dim types As Integer() = (If(documentTypes, Enumerable.Empty(Of Integer)()).
             Where(Function(value) value > 0 AndAlso value <> 11 AndAlso value <> 1011).
             Distinct().
@@ -382,8 +382,8 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
         includeKpis As Boolean,
         canViewAmounts As Boolean,
         cancellationToken As CancellationToken,
-        Optional kpiContext As SilaWorkspaceDashboardContext = Nothing) As Task(Of SilaWorkspaceMyWorkResult)
-        Dim result As New SilaWorkspaceMyWorkResult()
+        Optional kpiContext As SilaWorkspaceDashboardContext = Nothing) As Task(Of VelratoWorkspaceMyWorkResult)
+        Dim result As New VelratoWorkspaceMyWorkResult()
         Dim userNo As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
         If userNo < 0 Then
             Return result
@@ -419,13 +419,13 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
     ''' SqlException, it reruns documents alone so the list still appears without tiles.
     ''' </summary>
     Private Shared Async Function LoadFamilyAsync(
-        result As SilaWorkspaceMyWorkResult,
+        result As VelratoWorkspaceMyWorkResult,
         documentsSql As String,
         metricsSql As String,
         metricParameters As IEnumerable(Of SqlParameter),
-        readKpis As Func(Of DataRow, List(Of SilaWorkspaceMetric)),
+        readKpis As Func(Of DataRow, List(Of VelratoWorkspaceMetric)),
         kpiDocumentType As Integer,
-        cancellationToken As CancellationToken) As Task(Of SilaWorkspaceMyWorkResult)
+        cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMyWorkResult)
         Dim fromDate As New SqlParameter("@MyWorkFromDate", SqlDbType.DateTime) With {
             .Value = Date.Today.AddDays(-DocumentWindowDays)
         }
@@ -472,7 +472,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
             ' A reader that returns Nothing is normalised to an empty list, so callers can rely on
             ' Kpis being a list whenever a metrics row was read.
             If result.Kpis Is Nothing Then
-                result.Kpis = New List(Of SilaWorkspaceMetric)()
+                result.Kpis = New List(Of VelratoWorkspaceMetric)()
             End If
             If result.Kpis.Count > 0 Then
                 result.KpiDocumentType = kpiDocumentType

@@ -66,7 +66,7 @@ Public NotInheritable Class SilaAccountCardService
     End Sub
 
     Public Shared Function LoadList(connectionString As String,
-                                    request As SilaAccountCardListRequest) As DataTable
+                                    request As VelratoAccountCardListRequest) As DataTable
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
         If request.ParentID < 0 OrElse request.TreeCostID < 0 OrElse
            request.ChartType < 0 OrElse request.ChartType > 2 Then
@@ -122,19 +122,19 @@ Public NotInheritable Class SilaAccountCardService
         End Using
     End Function
 
-    Public Shared Function Save(connectionString As String, request As SilaAccountCardSaveRequest) As Long
+    Public Shared Function Save(connectionString As String, request As VelratoAccountCardSaveRequest) As Long
         Dim ignored As Long = Nothing
         Return SaveCore(connectionString, request, False, ignored)
     End Function
 
     Friend Shared Function SaveMeasured(connectionString As String,
-                                        request As SilaAccountCardSaveRequest,
+                                        request As VelratoAccountCardSaveRequest,
                                         ByRef serverRoundtrips As Long) As Long
         Return SaveCore(connectionString, request, True, serverRoundtrips)
     End Function
 
     Private Shared Function SaveCore(connectionString As String,
-                                     request As SilaAccountCardSaveRequest,
+                                     request As VelratoAccountCardSaveRequest,
                                      measure As Boolean,
                                      ByRef serverRoundtrips As Long) As Long
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
@@ -212,7 +212,7 @@ Public NotInheritable Class SilaAccountCardService
 
     Private Shared Function InsertCard(connection As SqlConnection,
                                        transaction As SqlTransaction,
-                                       request As SilaAccountCardSaveRequest,
+                                       request As VelratoAccountCardSaveRequest,
                                        fields As Dictionary(Of String, Object)) As Long
         Dim hasParent = request.ParentID > 0
         Dim level = 0
@@ -299,7 +299,7 @@ Public NotInheritable Class SilaAccountCardService
 
     Private Shared Sub UpdateCard(connection As SqlConnection,
                                   transaction As SqlTransaction,
-                                  request As SilaAccountCardSaveRequest,
+                                  request As VelratoAccountCardSaveRequest,
                                   fields As Dictionary(Of String, Object))
         ' When a list scope is given, the card must still match that list's filters, or the edit
         ' fails as a missing account.
@@ -447,7 +447,7 @@ Public NotInheritable Class SilaAccountCardService
         Return result
     End Function
 
-    Private Shared Sub AddStamp(command As SqlCommand, request As SilaAccountCardSaveRequest)
+    Private Shared Sub AddStamp(command As SqlCommand, request As VelratoAccountCardSaveRequest)
         command.Parameters.Add("@user", SqlDbType.BigInt).Value = request.EditUser
         ' The edit stamp stores date and time in separate columns.
         command.Parameters.Add("@date", SqlDbType.[Date]).Value = request.EditAt.Date
@@ -457,7 +457,7 @@ Public NotInheritable Class SilaAccountCardService
     Private Shared Function ReadCardForUpdate(connection As SqlConnection,
                                               transaction As SqlTransaction,
                                               id As Long,
-                                              Optional listScope As SilaAccountCardListRequest = Nothing) As DataRow
+                                              Optional listScope As VelratoAccountCardListRequest = Nothing) As DataRow
         Dim query = "SELECT t.* FROM dbo.TblTree t WITH (UPDLOCK,HOLDLOCK) WHERE t.TreeID=@id AND ISNULL(t.Del,0)<>1"
         If listScope IsNot Nothing AndAlso listScope.ParentID > 0 Then
             query &= " AND " & SilaAccountCardMembership.ListPredicate(connection, transaction, listScope.ChartType) &

@@ -18,7 +18,7 @@ Friend NotInheritable Class SilaAccountCardsSchemaCapabilitiesCache
     End Sub
 
     Friend Shared Async Function GetAsync(cancellationToken As CancellationToken) As Task(Of SilaAccountCardsSchemaCapabilities)
-        Dim sessionKey = SilaWorkspaceShortcutSessionKey.CaptureCurrent(Long.MinValue)
+        Dim sessionKey = VelratoWorkspaceShortcutSessionKey.CaptureCurrent(Long.MinValue)
         ' Without a usable database identity the Empty result is returned and nothing is cached.
         If sessionKey Is Nothing OrElse Not sessionKey.IsValid OrElse String.IsNullOrWhiteSpace(sessionKey.DatabaseIdentity) Then
             Return SilaAccountCardsSchemaCapabilities.Empty(String.Empty)
@@ -44,7 +44,7 @@ Friend NotInheritable Class SilaAccountCardsSchemaCapabilitiesCache
         Return schemaCapabilities
     End Function
 
-    Private Shared Async Function LoadCoreAsync(sessionKey As SilaWorkspaceShortcutSessionKey) As Task(Of SilaAccountCardsSchemaCapabilities)
+    Private Shared Async Function LoadCoreAsync(sessionKey As VelratoWorkspaceShortcutSessionKey) As Task(Of SilaAccountCardsSchemaCapabilities)
         Try
             Dim columNames As New List(Of String)()
             Dim membershipViewExists As Boolean = False
@@ -92,13 +92,13 @@ Public NotInheritable Class SilaWorkspaceModuleDashboardProviderFactory
     Private Sub New()
     End Sub
 
-    Public Shared Function Create(moduleDefinition As SilaWorkspaceModuleDefinition) As ISilaWorkspaceModuleDashboardProvider
+    Public Shared Function Create(moduleDefinition As VelratoWorkspaceModuleDefinition) As ISilaWorkspaceModuleDashboardProvider
         Dim key = If(moduleDefinition Is Nothing, String.Empty, moduleDefinition.DashboardProviderKey)
         Select Case key.Trim().ToUpperInvariant()
             Case "SYSTEMSTATUS"
                 Return New SilaWorkspaceSystemStatusProvider(moduleDefinition)
             Case "RECEIPTS.FOREIGNCURRENCY"
-                Return New SilaForeignCurrencyWorkspaceDashboardProvider()
+                Return New VelratoForeignCurrencyWorkspaceDashboardProvider()
             Case "FIXEDASSETS"
                 Return New FendaTraedAssetsWorkspaceDashboardProvider()
             Case "ACCOUNTCARDS"

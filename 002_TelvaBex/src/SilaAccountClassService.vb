@@ -32,17 +32,17 @@ Public NotInheritable Class SilaAccountClassService
         End Using
     End Function
 
-    Public Shared Function Suggest(cs As String) As List(Of SilaAccountClassSuggestionRow)
+    Public Shared Function Suggest(cs As String) As List(Of VelratoAccountClassSuggestionRow)
         Using c As New SqlConnection(cs)
             c.Open()
             Return SuggestCore(c)
         End Using
     End Function
 
-    Private Shared Function SuggestCore(connection As SqlConnection) As List(Of SilaAccountClassSuggestionRow)
+    Private Shared Function SuggestCore(connection As SqlConnection) As List(Of VelratoAccountClassSuggestionRow)
         Dim schema = HasColumns(connection)
         Dim request As New SilaAccountClassRequest With {.ChartMode = ChartMode(connection)}
-        Dim rows As New List(Of SilaAccountClassSuggestionRow)
+        Dim rows As New List(Of VelratoAccountClassSuggestionRow)
         Dim names As New Dictionary(Of Long, String)
         ' Deleted accounts are excluded. Missing IsMa and IsDa default to true.
         Using tree As New SqlCommand("SELECT TreeID,ISNULL(TreeParentID,0) TreeParentID,ISNULL(TreeNum,N'') TreeNum,ISNULL(TreeName,N'') TreeName,ISNULL(TreeType,N'') TreeType,ISNULL(TreeLevel,0) TreeLevel,ISNULL(IsMa,1) IsMa,ISNULL(IsDa,1) IsDa," & If(schema, "ISNULL(AccountClass,N'') AccountClass,CONVERT(int,ISNULL(AccountClassManual,0)) AccountClassManual ", "N'' AccountClass,0 AccountClassManual ") & "FROM dbo.TblTree WHERE ISNULL(Del,0)<>1 ORDER BY TreeID", connection)
@@ -64,7 +64,7 @@ Public NotInheritable Class SilaAccountClassService
                     ' Names are collected for financial-map classification, which needs the
                     ' account name alongside the codes.
                     names(input.TreeID) = input.TreeName
-                    rows.Add(New SilaAccountClassSuggestionRow With {.TreeID = input.TreeID, .TreeParentID = input.TreeParentID, .TreeNum = input.TreeNum, .TreeName = input.TreeName, .TreeLevel = CInt(ToLong(r("TreeLevel"))), .StoredClass = input.StoredClass, .StoredManual = input.StoredManual})
+                    rows.Add(New VelratoAccountClassSuggestionRow With {.TreeID = input.TreeID, .TreeParentID = input.TreeParentID, .TreeNum = input.TreeNum, .TreeName = input.TreeName, .TreeLevel = CInt(ToLong(r("TreeLevel"))), .StoredClass = input.StoredClass, .StoredManual = input.StoredManual})
                 End While
             End Using
         End Using
@@ -195,8 +195,8 @@ Public NotInheritable Class SilaAccountClassService
         End Using
     End Sub
 
-    Public Shared Function ApplyAuto(cs As String, overwriteManual As Boolean, user As Long) As SilaAccountClassApplyResult
-        Dim result As New SilaAccountClassApplyResult
+    Public Shared Function ApplyAuto(cs As String, overwriteManual As Boolean, user As Long) As VelratoAccountClassApplyResult
+        Dim result As New VelratoAccountClassApplyResult
         Using c As New SqlConnection(cs)
             c.Open()
             If Not HasColumns(c) Then
@@ -205,7 +205,7 @@ Public NotInheritable Class SilaAccountClassService
             End If
 
             Dim rows = SuggestCore(c)
-            Dim updates As New List(Of SilaAccountClassSuggestionRow)
+            Dim updates As New List(Of VelratoAccountClassSuggestionRow)
             For Each row In rows
                 ' Suggested and Unclassified count every account, including skipped manual ones.
                 If row.SuggestedClass.Length > 0 Then result.Suggested += 1 Else result.Unclassified += 1

@@ -642,7 +642,7 @@ Public NotInheritable Class SilaAccountQuickActions
                    "هذا الحساب ليس من بطاقات العملاء أو الموردين أو غيرها؛ فتحه يحتاج صلاحية «دليل الحسابات»."))
             Return
         End If
-        Using card As SilaAccountEditorForm =
+        Using card As VelratoAccountEditorForm =
             If(cardEntry, SilaAccountScreens.CreateCard(kind.Permission), SilaAccountScreens.CreateChart())
             card.MinimizeBox = False
             If cardEntry Then

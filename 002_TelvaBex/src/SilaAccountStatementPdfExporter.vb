@@ -19,7 +19,7 @@ Public NotInheritable Class SilaAccountStatementPdfExporter
         End If
 
         Dim scope As SilaCapturedReportReadScope
-        Dim formats As SilaNumberFormat.Snapshot
+        Dim formats As VelratoNumberFormat.Snapshot
         Try
             ' The read scope is captured on the calling thread and entered on the worker
             ' thread around ExportCore. If capture fails, nothing is exported.
@@ -56,7 +56,7 @@ Public NotInheritable Class SilaAccountStatementPdfExporter
     End Function
 
     Private Shared Function ExportCore(statementRows As DataTable, plan As SilaQueryPlan, logContext As SilaAiLogContext,
-                                       numberFormats As SilaNumberFormat.Snapshot) As SilaPdfExportResult
+                                       numberFormats As VelratoNumberFormat.Snapshot) As SilaPdfExportResult
         ' This does nothing if the folder already exists.
         Directory.CreateDirectory(SilaPdfResultExporter.PdfFolderPath)
 

@@ -28,7 +28,7 @@ Friend NotInheritable Class SilaAccountStatementProvider
     ''' Listed with Implemented False and date params only. No fields are exposed, so nothing
     ''' can be selected from it.
     ''' </summary>
-    Public Overrides Function Describe(ByVal ctx As SilaReportStudioContext) As SilaReportDatasetMetadata
+    Public Overrides Function Describe(ByVal ctx As VelratoReportStudioContext) As SilaReportDatasetMetadata
         Dim metadata As New SilaReportDatasetMetadata() With {
             .DatasetId = Id,
             .Title = "كشف حساب",
@@ -44,7 +44,7 @@ Friend NotInheritable Class SilaAccountStatementProvider
     ''' Always Unavailable, with no right check and no query. ctx, definition and the period are
     ''' ignored.
     ''' </summary>
-    Public Overrides Function Load(ByVal ctx As SilaReportStudioContext, ByVal definition As SilaReportDefinition, ByVal resolvedPeriod As KeyValuePair(Of Date, Date), ByVal token As CancellationToken, ByVal errors As List(Of String)) As SilaReportProviderResult
+    Public Overrides Function Load(ByVal ctx As VelratoReportStudioContext, ByVal definition As VelratoReportDefinition, ByVal resolvedPeriod As KeyValuePair(Of Date, Date), ByVal token As CancellationToken, ByVal errors As List(Of String)) As SilaReportProviderResult
         Return SilaReportProviderResult.Failed(SilaReportProviderState.Unavailable, "موفّر كشف الحساب غير مطبّق بعد.")
     End Function
 

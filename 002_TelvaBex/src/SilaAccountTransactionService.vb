@@ -1090,11 +1090,11 @@ Friend NotInheritable Class SilaAccountTransactionService
             .QaidNote = Txt(payload.Note), .DocumentNo = "",
             .SaveUser = userNo, .SaveDate = now.Date, .SaveTime = now.TimeOfDay,
             .ShiftID = payload.ShiftID, .IsQaidFirst = 0, .IsQaidLast = 0, .RolloverID = 0,
-            .ValidationContext = New SilaQaidLineValidationContext With {
+            .ValidationContext = New VelratoQaidLineValidationContext With {
                 .DefaultCurrencyID = plan.BaseCurrID, .DefaultCurrencyName = "",
                 .RequireCostCenter = False, .CanEdit = True}}
         ' سطران: مدين ودائن بالقيمة نفسها.
-        Dim lines As New List(Of SilaQaidLineDraft) From {
+        Dim lines As New List(Of VelratoQaidLineDraft) From {
             JournalLine(plan, payload, plan.DebitTreeID, plan.DebitCostCenterID, isDebit:=True),
             JournalLine(plan, payload, plan.CreditTreeID, plan.CreditCostCenterID, isDebit:=False)}
         Dim committed = JournalCommit(request, lines, c, tx)
@@ -1114,7 +1114,7 @@ Friend NotInheritable Class SilaAccountTransactionService
     ''' حفظ القيد بالبديل المضبوط في JournalCommitter إن وُجد، وإلا بمسار حفظ القيود المعتاد.
     ''' </summary>
     Private Shared Function JournalCommit(request As SilaQaidFirstLineCommitRequest,
-                                          lines As IList(Of SilaQaidLineDraft),
+                                          lines As IList(Of VelratoQaidLineDraft),
                                           c As SqlConnection, tx As SqlTransaction) As SilaQaidBatchCommitResult
         Dim committer = JournalCommitter
         If committer IsNot Nothing Then
@@ -1126,8 +1126,8 @@ Friend NotInheritable Class SilaAccountTransactionService
     Private Shared Function JournalLine(plan As SilaAccountTxnPlan,
                                         payload As SilaAccountTxnPayload,
                                         treeId As Long, costCenter As Long,
-                                        isDebit As Boolean) As SilaQaidLineDraft
-        Dim l As New SilaQaidLineDraft With {
+                                        isDebit As Boolean) As VelratoQaidLineDraft
+        Dim l As New VelratoQaidLineDraft With {
             .TreeID = treeId, .TreeCostID = costCenter,
             .ProjectID = payload.ProjectID, .ProjectItemID = payload.ProjectItemID,
             .CurrID = plan.CurrID, .CurrSarf = plan.Rate,

@@ -36,7 +36,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
             Return True
         End If
 
-        Dim scenarioProposal As SilaAccountingAdvisorProposal = Nothing
+        Dim scenarioProposal As VelratoAccountingAdvisorProposal = Nothing
         ' The scenario service gets the first chance to build the proposal. The permission check
         ' runs only after it recognises the request, and before either its direct result or its
         ' draft reaches the user.
@@ -86,7 +86,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
             Return True
         End If
 
-        Dim proposal As SilaAccountingAdvisorProposal = BuildProposal(chatId, rawInput, normalizedInput, logContext)
+        Dim proposal As VelratoAccountingAdvisorProposal = BuildProposal(chatId, rawInput, normalizedInput, logContext)
         ' An empty proposal still ends the exchange here, with the proposal's own advice if there
         ' is any, otherwise an example of the expected phrasing.
         If proposal Is Nothing OrElse proposal.Draft Is Nothing OrElse proposal.Draft.Lines Is Nothing OrElse proposal.Draft.Lines.Count = 0 Then
@@ -107,7 +107,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
     Private Shared Function BuildProposal(chatId As Long,
                                           originalText As String,
                                           normalizedText As String,
-                                          logContext As SilaAiLogContext) As SilaAccountingAdvisorProposal
+                                          logContext As SilaAiLogContext) As VelratoAccountingAdvisorProposal
         Dim template As String = DetectTemplate(normalizedText)
         If template = "" Then
             Return BuildAiJournalProposal(chatId, originalText, normalizedText, logContext)
@@ -185,7 +185,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
                 Return Nothing
         End Select
 
-        Return New SilaAccountingAdvisorProposal() With {
+        Return New VelratoAccountingAdvisorProposal() With {
             .TemplateKey = template,
             .TemplateTitle = title,
             .AdviceText = BuildAdviceText(title, explanation.ToString(), amount, employeeCount, draft),
@@ -197,7 +197,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
     Private Shared Function BuildAiJournalProposal(chatId As Long,
                                                    originalText As String,
                                                    normalizedText As String,
-                                                   logContext As SilaAiLogContext) As SilaAccountingAdvisorProposal
+                                                   logContext As SilaAiLogContext) As VelratoAccountingAdvisorProposal
         If IsReportLikeRequest(normalizedText) Then
             Return Nothing
         End If
@@ -216,11 +216,11 @@ Public NotInheritable Class SilaAccountingAdvisorService
             ' Absent or mistyped fields read as empty.
             Dim root As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(json)
             Dim questions As List(Of String) = ReadStringArray(root("questions"))
-            Dim aiLines As List(Of SilaAiJournalLineProposal) = ReadAiJournalLines(root("lines"))
+            Dim aiLines As List(Of VelratoAiJournalLineProposal) = ReadAiJournalLines(root("lines"))
             ' Questions without lines produce an advice-only answer with an empty draft, so the
             ' caller replies with the questions and starts no draft.
             If aiLines.Count = 0 AndAlso questions.Count > 0 Then
-                Return New SilaAccountingAdvisorProposal() With {
+                Return New VelratoAccountingAdvisorProposal() With {
                     .TemplateKey = "ai_journal_questions",
                     .TemplateTitle = "قيد مالي ذكي",
                     .AdviceText = "أحتاج هذه البيانات قبل اقتراح القيد:" & vbCrLf & String.Join(vbCrLf, questions.ToArray()),
@@ -245,7 +245,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
             ' Lines whose side cannot be read as debit or credit are skipped. A non-positive AI
             ' amount is replaced by the amount found in the user's own text, and each line is then
             ' matched to an account by its own text and group hint.
-            For Each aiLine As SilaAiJournalLineProposal In aiLines
+            For Each aiLine As VelratoAiJournalLineProposal In aiLines
                 Dim side As String = NormalizeAiSide(aiLine.Side)
                 If side = "" Then Continue For
 
@@ -262,7 +262,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
             End If
             Dim validationMessage As String = ""
             If Not DraftLooksBalancedOrAwaitingAmount(draft, validationMessage) Then
-                Return New SilaAccountingAdvisorProposal() With {
+                Return New VelratoAccountingAdvisorProposal() With {
                     .TemplateKey = "ai_journal_invalid",
                     .TemplateTitle = "قيد مالي ذكي",
                     .AdviceText = validationMessage & vbCrLf & "اكتب العملية مع الحساب المدين والدائن أو المبلغ بشكل أوضح.",
@@ -289,7 +289,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
                 {"title", title}
             })
 
-            Return New SilaAccountingAdvisorProposal() With {
+            Return New VelratoAccountingAdvisorProposal() With {
                 .TemplateKey = "ai_journal",
                 .TemplateTitle = title,
                 .AdviceText = BuildAdviceText(title, explanation, fallbackAmount, 0, draft),
@@ -309,14 +309,14 @@ Public NotInheritable Class SilaAccountingAdvisorService
     Private Shared Function BuildGenericFallbackProposal(chatId As Long,
                                                          originalText As String,
                                                          amount As Decimal,
-                                                         logContext As SilaAiLogContext) As SilaAccountingAdvisorProposal
+                                                         logContext As SilaAiLogContext) As VelratoAccountingAdvisorProposal
         Dim draft As New SilaJournalEntryDraft() With {
             .ChatId = chatId,
             .OriginalText = originalText,
             .Note = CleanNote(originalText)
         }
 
-        Return New SilaAccountingAdvisorProposal() With {
+        Return New VelratoAccountingAdvisorProposal() With {
             .TemplateKey = "ai_journal_fallback",
             .TemplateTitle = "قيد مالي",
             .AdviceText = "فهمت أنك تريد تحويل العملية إلى قيد مالي، لكن أحتاج تحديد المدين والدائن أو نوع العملية بشكل أوضح." & vbCrLf &
@@ -339,7 +339,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
             Return
         End If
 
-        Dim employees As List(Of SilaPayrollEmployeeAccount) = LoadPayrollEmployeeAccounts(logContext)
+        Dim employees As List(Of VelratoPayrollEmployeeAccount) = LoadPayrollEmployeeAccounts(logContext)
         If employees.Count = 0 Then
             explanation.AppendLine("لا توجد مرتبات مسجلة للموظفين في TblTree.EmpMoratab.")
             Return
@@ -349,7 +349,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
         ' already-rounded values, so the debit total equals the sum of the credits. Math.Round on
         ' Decimal rounds midpoints to even.
         Dim totalSalary As Decimal = 0D
-        For Each employee As SilaPayrollEmployeeAccount In employees
+        For Each employee As VelratoPayrollEmployeeAccount In employees
             totalSalary += Math.Round(employee.Salary, 3)
         Next
         totalSalary = Math.Round(totalSalary, 3)
@@ -367,7 +367,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
         Dim expenseResolved As Boolean = ApplyPayrollExpenseAccount(expenseLine, explanation, logContext)
         draft.Lines.Add(expenseLine)
 
-        For Each employee As SilaPayrollEmployeeAccount In employees
+        For Each employee As VelratoPayrollEmployeeAccount In employees
             Dim creditLine As SilaJournalEntryLineDraft = CreateLine("credit", employee.TreeName, employee.Salary, "قيد مرتبات الموظفين", "الموظفين")
             creditLine.AccountId = employee.TreeId
             creditLine.AccountCode = employee.TreeNum
@@ -394,8 +394,8 @@ Public NotInheritable Class SilaAccountingAdvisorService
     ''' whose hierarchy mentions the employees group first, then by code and name. A query failure
     ''' yields an empty list, which the caller reports as no salaries recorded.
     ''' </summary>
-    Private Shared Function LoadPayrollEmployeeAccounts(logContext As SilaAiLogContext) As List(Of SilaPayrollEmployeeAccount)
-        Dim employees As New List(Of SilaPayrollEmployeeAccount)
+    Private Shared Function LoadPayrollEmployeeAccounts(logContext As SilaAiLogContext) As List(Of VelratoPayrollEmployeeAccount)
+        Dim employees As New List(Of VelratoPayrollEmployeeAccount)
         Dim baseDeleteExpr As String = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "t", "Del")
         Dim childDeleteExpr As String = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "child", "Del")
         Dim leafJoinCondition As String = "child.TreeParentID=t.TreeID"
@@ -423,7 +423,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
         Try
             Dim table As DataTable = SilaSqlExecutor.ExecuteLookup(sql.ToString(), New List(Of SqlParameter)(), logContext)
             For Each row As DataRow In table.Rows
-                Dim employee As New SilaPayrollEmployeeAccount() With {
+                Dim employee As New VelratoPayrollEmployeeAccount() With {
                     .TreeId = SafeRowInt(row, "TreeID"),
                     .TreeNum = SafeRowString(row, "TreeNum"),
                     .TreeName = SafeRowString(row, "TreeName"),
@@ -452,7 +452,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
                                                        logContext As SilaAiLogContext) As Boolean
         Dim configuredSalaryAccount As Integer = GetRuntimeTreeDrValue("TreeID_Moratabat")
         If configuredSalaryAccount > 0 Then
-            Dim configuredCandidate As SilaAdvisorAccountCandidate = LoadAdvisorAccountById(configuredSalaryAccount, logContext)
+            Dim configuredCandidate As VelratoAdvisorAccountCandidate = LoadAdvisorAccountById(configuredSalaryAccount, logContext)
             If configuredCandidate IsNot Nothing AndAlso configuredCandidate.TreeId > 0 Then
                 ApplyAdvisorCandidate(line, configuredCandidate)
                 explanation.AppendLine("تم استخدام حساب المرتبات المحدد في إعدادات دليل الحسابات.")
@@ -460,13 +460,13 @@ Public NotInheritable Class SilaAccountingAdvisorService
             End If
         End If
 
-        Dim candidates As List(Of SilaAdvisorAccountCandidate) = FindAdvisorAccounts(
+        Dim candidates As List(Of VelratoAdvisorAccountCandidate) = FindAdvisorAccounts(
             New String() {"مصروف رواتب وأجور", "مصروف رواتب", "مصروف مرتبات", "رواتب وأجور", "أجور ومرتبات", "رواتب", "مرتبات", "اجور", "أجور", "Salaries", "Wages"},
             New String() {"مصروف", "مصروفات"},
             logContext)
         If candidates.Count = 0 Then Return False
 
-        Dim selected As SilaAdvisorAccountCandidate = candidates(0)
+        Dim selected As VelratoAdvisorAccountCandidate = candidates(0)
         Dim secondScore As Decimal = If(candidates.Count > 1, candidates(1).Score, 0D)
         If candidates.Count = 1 OrElse (selected.Score >= 92D AndAlso (selected.Score - secondScore) >= 20D) Then
             ApplyAdvisorCandidate(line, selected)
@@ -480,7 +480,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
     ''' current session, and for any query failure. A hit carries a fixed score of 100.
     ''' </summary>
     Private Shared Function LoadAdvisorAccountById(treeId As Integer,
-                                                   logContext As SilaAiLogContext) As SilaAdvisorAccountCandidate
+                                                   logContext As SilaAiLogContext) As VelratoAdvisorAccountCandidate
         If treeId <= 0 Then Return Nothing
 
         Dim baseDeleteExpr As String = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "t", "Del")
@@ -512,7 +512,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
             If table.Rows.Count = 0 Then Return Nothing
 
             Dim row As DataRow = table.Rows(0)
-            Return New SilaAdvisorAccountCandidate() With {
+            Return New VelratoAdvisorAccountCandidate() With {
                 .TreeId = SafeRowInt(row, "TreeID"),
                 .TreeNum = SafeRowString(row, "TreeNum"),
                 .TreeName = SafeRowString(row, "TreeName"),
@@ -526,7 +526,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
     End Function
 
     Private Shared Sub ApplyAdvisorCandidate(line As SilaJournalEntryLineDraft,
-                                             candidate As SilaAdvisorAccountCandidate)
+                                             candidate As VelratoAdvisorAccountCandidate)
         If line Is Nothing OrElse candidate Is Nothing Then Return
         line.AccountId = candidate.TreeId
         line.AccountCode = candidate.TreeNum
@@ -926,10 +926,10 @@ Public NotInheritable Class SilaAccountingAdvisorService
                                                logContext As SilaAiLogContext)
         If line Is Nothing Then Return
 
-        Dim candidates As List(Of SilaAdvisorAccountCandidate) = FindAdvisorAccounts(terms, groupTerms, logContext)
+        Dim candidates As List(Of VelratoAdvisorAccountCandidate) = FindAdvisorAccounts(terms, groupTerms, logContext)
         If candidates.Count = 0 Then Return
 
-        Dim selected As SilaAdvisorAccountCandidate = candidates(0)
+        Dim selected As VelratoAdvisorAccountCandidate = candidates(0)
         Dim secondScore As Decimal = If(candidates.Count > 1, candidates(1).Score, 0D)
         ' A line takes an account only when there is exactly one candidate, or the top score is at
         ' least 92 and leads the second by at least 20. Otherwise the line keeps its free text and
@@ -946,12 +946,12 @@ Public NotInheritable Class SilaAccountingAdvisorService
 
     Private Shared Function FindAdvisorAccounts(terms As IEnumerable(Of String),
                                                 groupTerms As IEnumerable(Of String),
-                                                logContext As SilaAiLogContext) As List(Of SilaAdvisorAccountCandidate)
+                                                logContext As SilaAiLogContext) As List(Of VelratoAdvisorAccountCandidate)
         Dim searchTerms As List(Of String) = CleanTerms(terms)
         Dim hierarchyTerms As List(Of String) = CleanTerms(groupTerms)
         Dim allTerms As New List(Of String)(searchTerms)
         allTerms.AddRange(hierarchyTerms)
-        If allTerms.Count = 0 Then Return New List(Of SilaAdvisorAccountCandidate)
+        If allTerms.Count = 0 Then Return New List(Of VelratoAdvisorAccountCandidate)
 
         Dim sql As New StringBuilder()
         Dim baseDeleteExpr As String = SilaRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "t", "Del")
@@ -991,11 +991,11 @@ Public NotInheritable Class SilaAccountingAdvisorService
                 .Value = "%" & allTerms(index) & "%"
             })
         Next
-        Dim candidates As New List(Of SilaAdvisorAccountCandidate)
+        Dim candidates As New List(Of VelratoAdvisorAccountCandidate)
         Try
             Dim table As DataTable = SilaSqlExecutor.ExecuteLookup(sql.ToString(), parameters, logContext)
             For Each row As DataRow In table.Rows
-                Dim candidate As New SilaAdvisorAccountCandidate() With {
+                Dim candidate As New VelratoAdvisorAccountCandidate() With {
                     .TreeId = SafeRowInt(row, "TreeID"),
                     .TreeNum = SafeRowString(row, "TreeNum"),
                     .TreeName = SafeRowString(row, "TreeName"),
@@ -1025,7 +1025,7 @@ Public NotInheritable Class SilaAccountingAdvisorService
     ''' names then adds 12, so scores can exceed 100. Example: a name containing the term scores 82,
     ''' and two hierarchy hits raise it to 106.
     ''' </summary>
-    Private Shared Function ScoreCandidate(candidate As SilaAdvisorAccountCandidate,
+    Private Shared Function ScoreCandidate(candidate As VelratoAdvisorAccountCandidate,
                                            row As DataRow,
                                            searchTerms As List(Of String),
                                            hierarchyTerms As List(Of String)) As Decimal
@@ -1448,14 +1448,14 @@ Public NotInheritable Class SilaAccountingAdvisorService
         Return result
     End Function
 
-    Private Shared Function ReadAiJournalLines(token As Newtonsoft.Json.Linq.JToken) As List(Of SilaAiJournalLineProposal)
-        Dim result As New List(Of SilaAiJournalLineProposal)
+    Private Shared Function ReadAiJournalLines(token As Newtonsoft.Json.Linq.JToken) As List(Of VelratoAiJournalLineProposal)
+        Dim result As New List(Of VelratoAiJournalLineProposal)
         If token Is Nothing OrElse token.Type <> Newtonsoft.Json.Linq.JTokenType.Array Then Return result
 
         For Each child As Newtonsoft.Json.Linq.JToken In token.Children()
             If child Is Nothing OrElse child.Type <> Newtonsoft.Json.Linq.JTokenType.Object Then Continue For
             Dim item As Newtonsoft.Json.Linq.JObject = DirectCast(child, Newtonsoft.Json.Linq.JObject)
-            Dim line As New SilaAiJournalLineProposal() With {
+            Dim line As New VelratoAiJournalLineProposal() With {
                 .Side = ReadJsonString(item("side")),
                 .AccountText = CleanAccountPhrase(ReadJsonString(item("account_text"))),
                 .AccountGroupHint = NormalizeSpaces(ReadJsonString(item("group_hint"))),

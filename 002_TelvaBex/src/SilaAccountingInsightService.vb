@@ -142,13 +142,13 @@ Public NotInheritable Class SilaAccountingInsightService
     ''' This never returns Nothing. An unresolved range becomes an empty range, which callers
     ''' treat as all periods.
     ''' </summary>
-    Friend Shared Function ResolveDateRange(userText As String, logContext As SilaAiLogContext) As SilaPlanDateRange
-        Dim range As SilaPlanDateRange = SilaDateRangeResolver.Resolve(userText, New SilaPlanDateRange(), logContext)
-        If range Is Nothing Then range = New SilaPlanDateRange()
+    Friend Shared Function ResolveDateRange(userText As String, logContext As SilaAiLogContext) As VelratoPlanDateRange
+        Dim range As VelratoPlanDateRange = SilaDateRangeResolver.Resolve(userText, New VelratoPlanDateRange(), logContext)
+        If range Is Nothing Then range = New VelratoPlanDateRange()
         Return range
     End Function
 
-    Friend Shared Function FormatDateRange(range As SilaPlanDateRange) As String
+    Friend Shared Function FormatDateRange(range As VelratoPlanDateRange) As String
         ' Both ends are required. A range with only one end is reported as all periods, which
         ' matches AppendDateCondition adding no filter for it.
         If range Is Nothing OrElse String.IsNullOrWhiteSpace(range.From) OrElse String.IsNullOrWhiteSpace(range.To) Then
@@ -158,7 +158,7 @@ Public NotInheritable Class SilaAccountingInsightService
         Return range.From & " إلى " & range.To
     End Function
 
-    Friend Shared Sub AppendDateCondition(conditions As List(Of String), parameters As List(Of SqlParameter), dateExpression As String, range As SilaPlanDateRange)
+    Friend Shared Sub AppendDateCondition(conditions As List(Of String), parameters As List(Of SqlParameter), dateExpression As String, range As VelratoPlanDateRange)
         If conditions Is Nothing OrElse parameters Is Nothing OrElse range Is Nothing Then Return
         If String.IsNullOrWhiteSpace(range.From) OrElse String.IsNullOrWhiteSpace(range.To) Then Return
 

@@ -81,7 +81,7 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
             Return SilaProcessResult.CreateFailure("حدد الحساب المطلوب تحليله. مثال: حلل حركة حساب الخزينة الرئيسية شهر 4.", "")
         End If
 
-        Dim resolution = SilaTreeResolver.Resolve(New SilaEntityRef("account") With {.Text = accountText}, "account", logContext)
+        Dim resolution = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = accountText}, "account", logContext)
         If resolution Is Nothing OrElse Not resolution.IsResolved Then
             Return SilaProcessResult.CreateFailure(BuildAccountResolutionMessage(accountText, resolution), "")
         End If
@@ -247,7 +247,7 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
         Dim accountText = ExtractInventoryAccountText(userText)
         If accountText = "" Then accountText = "المخزون"
 
-        Dim resolution = SilaTreeResolver.Resolve(New SilaEntityRef("account") With {.Text = accountText}, "account", logContext)
+        Dim resolution = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = accountText}, "account", logContext)
         If resolution Is Nothing OrElse Not resolution.IsResolved Then
             Return SilaProcessResult.CreateFailure("لم أستطع تحديد حساب المخزون المطلوب. اكتب اسم الحساب مثل: حساب مخزون البضاعة، أو اختر حساب المخزون من دليل الحسابات.", "")
         End If
@@ -378,7 +378,7 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
         Return SilaProcessResult.CreateSuccess(answer, differenceSql, If(differencesDt Is Nothing, 0, differencesDt.Rows.Count), "inventory_account_reconciliation", "", "", "", "application/pdf")
     End Function
 
-    Private Shared Function BuildAccountPdfReport(title As String, account As SilaEntityRef, aggregateChildren As Boolean, range As SilaPlanDateRange, opening As Decimal, debit As Decimal, credit As Decimal, closing As Decimal, explanation As String, topDt As DataTable, categoryDt As DataTable, warningDt As DataTable) As SilaGenericTableReport
+    Private Shared Function BuildAccountPdfReport(title As String, account As VelratoEntityRef, aggregateChildren As Boolean, range As VelratoPlanDateRange, opening As Decimal, debit As Decimal, credit As Decimal, closing As Decimal, explanation As String, topDt As DataTable, categoryDt As DataTable, warningDt As DataTable) As SilaGenericTableReport
         ' The count is the four summary rows plus the rows of each result table. For example, 10
         ' top movements, 5 sources and no warnings give 19. The fallback and recommendation rows
         ' are not counted.
@@ -425,7 +425,7 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
         Return report
     End Function
 
-    Private Shared Function BuildInventoryReconPdfReport(account As SilaEntityRef, range As SilaPlanDateRange, stockSummary As DataRow, qaidSummary As DataRow, differenceRows As DataTable, stockValue As Decimal, qaidValue As Decimal, difference As Decimal) As SilaGenericTableReport
+    Private Shared Function BuildInventoryReconPdfReport(account As VelratoEntityRef, range As VelratoPlanDateRange, stockSummary As DataRow, qaidSummary As DataRow, differenceRows As DataTable, stockValue As Decimal, qaidValue As Decimal, difference As Decimal) As SilaGenericTableReport
         Dim title = "مطابقة حساب المخزون مع حركة المخزون"
         ' The count is the five summary rows plus the detailed difference rows.
         Dim report = New SilaGenericTableReport() With {
@@ -496,7 +496,7 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
         Return pdf
     End Function
 
-    Private Shared Function BuildAccountShortMessage(account As SilaEntityRef, range As SilaPlanDateRange, opening As Decimal, debit As Decimal, credit As Decimal, closing As Decimal, explanation As String, topDt As DataTable, warningDt As DataTable, pdfAttached As Boolean) As String
+    Private Shared Function BuildAccountShortMessage(account As VelratoEntityRef, range As VelratoPlanDateRange, opening As Decimal, debit As Decimal, credit As Decimal, closing As Decimal, explanation As String, topDt As DataTable, warningDt As DataTable, pdfAttached As Boolean) As String
         Dim sb = New StringBuilder()
         sb.AppendLine("تحليل حركة الحساب")
         sb.AppendLine("الحساب: " & BuildEntityLabel(account))
@@ -522,7 +522,7 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
         Return sb.ToString().Trim()
     End Function
 
-    Private Shared Function BuildInventoryReconMessage(account As SilaEntityRef, range As SilaPlanDateRange, stockSummary As DataRow, qaidSummary As DataRow, stockValue As Decimal, qaidValue As Decimal, difference As Decimal, differenceRows As DataTable, pdfAttached As Boolean) As String
+    Private Shared Function BuildInventoryReconMessage(account As VelratoEntityRef, range As VelratoPlanDateRange, stockSummary As DataRow, qaidSummary As DataRow, stockValue As Decimal, qaidValue As Decimal, difference As Decimal, differenceRows As DataTable, pdfAttached As Boolean) As String
         Dim sb = New StringBuilder()
         sb.AppendLine("مطابقة حساب المخزون مع حركة المخزون")
         sb.AppendLine("حساب المخزون: " & BuildEntityLabel(account))
@@ -610,7 +610,7 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
     ''' <summary>
     ''' Up to 20 children are fetched, but at most 10 are listed in the reply.
     ''' </summary>
-    Private Shared Function BuildParentAccountMessage(account As SilaEntityRef, logContext As SilaAiLogContext) As String
+    Private Shared Function BuildParentAccountMessage(account As VelratoEntityRef, logContext As SilaAiLogContext) As String
         Dim dt = SilaReadOnlySqlGuard.ExecuteSelect(
             "SELECT TOP 20" & vbLf & _
             "  ISNULL(t.TreeNum,N'') AS TreeNum," & vbLf & _
@@ -718,7 +718,7 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
     ''' Returns an always-true predicate unless both ends of the range are present, so a half-open
     ''' range covers all dates.
     ''' </summary>
-    Private Shared Function BuildPeriodPredicate(dateExpression As String, range As SilaPlanDateRange) As String
+    Private Shared Function BuildPeriodPredicate(dateExpression As String, range As VelratoPlanDateRange) As String
         If range Is Nothing OrElse String.IsNullOrWhiteSpace(range.From) OrElse String.IsNullOrWhiteSpace(range.To) Then
             Return "1 = 1"
         End If
@@ -729,7 +729,7 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
     ''' Both dates are added only when both ends are present. The strings are parsed with the
     ''' current culture, so they must be in a format that culture accepts.
     ''' </summary>
-    Private Shared Sub AddDateParameters(parameters As List(Of SqlParameter), range As SilaPlanDateRange)
+    Private Shared Sub AddDateParameters(parameters As List(Of SqlParameter), range As VelratoPlanDateRange)
         If parameters Is Nothing OrElse range Is Nothing Then Return
         If String.IsNullOrWhiteSpace(range.From) OrElse String.IsNullOrWhiteSpace(range.To) Then Return
 
@@ -737,7 +737,7 @@ Public NotInheritable Class SilaAccountingInventoryInsightService
         parameters.Add(New SqlParameter("@to_date", SqlDbType.Date) With {.Value = DateTime.Parse(range.To)})
     End Sub
 
-    Private Shared Function BuildEntityLabel(entity As SilaEntityRef) As String
+    Private Shared Function BuildEntityLabel(entity As VelratoEntityRef) As String
         If entity Is Nothing Then Return ""
         Dim code = If(entity.Code, "").Trim()
         Dim name = If(entity.Name, "").Trim()

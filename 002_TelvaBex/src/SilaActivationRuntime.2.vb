@@ -10,12 +10,12 @@ Partial Public Module SilaActivationRuntime
 
     Partial Friend NotInheritable Class dte
         Public plan As SilaActivationReplacementPlan
-        Public intent As SilaActivationReplacementIntent
+        Public intent As VelratoActivationReplacementIntent
         Public result As SilaActivationReplacementResult
         Public previousCode As String
-        Public replacementOperation As Func(Of SilaActivationReplacementIntent)
+        Public replacementOperation As Func(Of VelratoActivationReplacementIntent)
 
-        Friend Function Run() As SilaActivationReplacementIntent
+        Friend Function Run() As VelratoActivationReplacementIntent
             If replacementOperation Is Nothing Then
                 replacementOperation = Function()
                                            ' The session check runs inside the store lock, so a
@@ -23,7 +23,7 @@ Partial Public Module SilaActivationRuntime
                                            ' the replacement with an exception instead of a
                                            ' status.
                                            If Not LicenseSession.IsCurrent(plan.Discovery.Work) Then Throw New InvalidOperationException("STALE_CONTEXT")
-                                           Dim replacementState As SilaClientLicenseState = Nothing
+                                           Dim replacementState As VelratoClientLicenseState = Nothing
                                            Dim currentFingerprint As String = GetCurrentDeviceFingerprint()
                                            Dim activationService As New SilaModernActivationService(GetActivationConnectionString(8), 8)
                                            If Not activationService.TryActivate(LicenseSession.ReplacementPaths.AppCode, intent.Code, currentFingerprint, Environment.MachineName, Application.ProductVersion, plan.Discovery.Password, replacementState, intent.RequestId, intent.PreviousCode, intent.BusinessId) Then
@@ -51,7 +51,7 @@ Partial Public Module SilaActivationRuntime
                                            ' licence already holds the new code.
                                            SaveModernLicenseStateCore(replacementState, intent.Code, previousCode, currentFingerprint, True, True)
                                            If plan.Discovery.Work.Route = SilaLicenseRoute.Grouped Then
-                                               Dim releasedOwner As SilaCompanyBusinessIdentity = LicenseSession.ReleaseGroupedCompany(plan.Discovery, intent.PreviousBusinessId, AddressOf SilaCompanyBusinessRegistry.ReleaseGroupedBusiness, True)
+                                               Dim releasedOwner As VelratoCompanyBusinessIdentity = LicenseSession.ReleaseGroupedCompany(plan.Discovery, intent.PreviousBusinessId, AddressOf SilaCompanyBusinessRegistry.ReleaseGroupedBusiness, True)
                                                ' Throwing here skips AcceptSavedReplacement, so in
                                                ' the grouped route the reset store accepts the
                                                ' replacement only after the previous business has
@@ -76,13 +76,13 @@ Partial Public Module SilaActivationRuntime
     Friend NotInheritable Class dtf
         Public groupedCoordinator As SilaGroupedCoordinator
         Public businessId As Guid
-        Public intent As SilaActivationReplacementIntent
-        Public paths As SilaGroupedPaths
+        Public intent As VelratoActivationReplacementIntent
+        Public paths As VelratoGroupedPaths
 
         Friend Function Run() As Boolean
             ' A fresh Guid is passed on every call, while the lease id below stays stable across
             ' retries.
-            Dim context As SilaGroupedContext = groupedCoordinator.SelectContext("replacement-related", Guid.NewGuid(), businessId, True, intent.Code, 0L, 0L)
+            Dim context As VelratoGroupedContext = groupedCoordinator.SelectContext("replacement-related", Guid.NewGuid(), businessId, True, intent.Code, 0L, 0L)
             Dim deviceLeaseRequestId As Guid
             Using sha As SHA256 = SHA256.Create()
                 ' The lease request id is deterministic, so a retry for the same request and
@@ -95,8 +95,8 @@ Partial Public Module SilaActivationRuntime
                 Array.Copy(hash, identifier, identifier.Length)
                 deviceLeaseRequestId = New Guid(identifier)
             End Using
-            Dim request As New SilaGroupedRequest(SilaGroupedOperation.Activate, paths.AppCode, intent.Code, paths.DeviceFingerprint, businessId, context.Epoch, 0L, 0L, Nothing, Nothing, 0L, deviceLeaseRequestId, intent.PreviousCode)
-            Dim response As SilaGroupedResponse = New SilaGroupedActivationService(GetActivationConnectionString(8), 8).Execute(request, Nothing, Nothing, Nothing)
+            Dim request As New VelratoGroupedRequest(SilaGroupedOperation.Activate, paths.AppCode, intent.Code, paths.DeviceFingerprint, businessId, context.Epoch, 0L, 0L, Nothing, Nothing, 0L, deviceLeaseRequestId, intent.PreviousCode)
+            Dim response As VelratoGroupedResponse = New SilaGroupedActivationService(GetActivationConnectionString(8), 8).Execute(request, Nothing, Nothing, Nothing)
             ' Only a DeviceLease outcome reaches Commit. Every other outcome returns False without
             ' committing the context.
             If response.Outcome <> SilaGroupedOutcome.DeviceLease Then Return False
@@ -162,7 +162,7 @@ Partial Public Module SilaActivationRuntime
     End Class
 
     Friend NotInheritable Class dtl
-        Public state As SilaClientLicenseState
+        Public state As VelratoClientLicenseState
         Public activationCode As String
         Public ownerPhone As String
         Public deviceFingerprint As String
@@ -233,7 +233,7 @@ Partial Public Module SilaActivationRuntime
                     result = TryRefreshLicenseOnlineLegacy(SilaLicenseRefreshMode.Manual, 8)
                 Else
                     Dim activationService As New SilaModernActivationService(GetActivationConnectionString(8), 8)
-                    Dim refreshedState As SilaClientLicenseState = Nothing
+                    Dim refreshedState As VelratoClientLicenseState = Nothing
                     Dim currentFingerprint As String = GetCurrentDeviceFingerprint()
                     Dim refreshed As Boolean = activationService.TryRefresh(System.Convert.ToString(My.Settings.ApplicationName_).Trim(), savedActivationData.System_ACTIVATION, currentFingerprint, TelvaBexModule.TelvaBexVersion, refreshedState)
                     If refreshed AndAlso refreshedState IsNot Nothing AndAlso refreshedState.IsSuccessful AndAlso refreshedState.IsTrustworthyActiveSnapshot AndAlso refreshedState.AuthorityDecision.Kind = SilaClientLicenseAuthorityKind.Apply Then
@@ -245,7 +245,7 @@ Partial Public Module SilaActivationRuntime
                     ElseIf Not refreshed Then
                         result = TryRefreshLicenseOnlineLegacy(SilaLicenseRefreshMode.Manual, 8)
                     Else
-                        result = SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Inconclusive, If(refreshedState Is Nothing, "تعذر التحقق من الجهاز؛ التفعيل محفوظ.", SilaClientLicenseState.GetArabicResultMessage(refreshedState.ResultCode)), False, Nothing)
+                        result = SilaLicenseRefreshResult.FromStatus(SilaLicenseRefreshStatus.Inconclusive, If(refreshedState Is Nothing, "تعذر التحقق من الجهاز؛ التفعيل محفوظ.", VelratoClientLicenseState.GetArabicResultMessage(refreshedState.ResultCode)), False, Nothing)
                     End If
                 End If
             End If
@@ -271,13 +271,13 @@ End Module
 
 Public NotInheritable Class SilaActivationReplacementPlan
     Friend Discovery As SilaLicenseDiscovery
-    Friend Journal As SilaActivationReplacementJournal
+    Friend Journal As VelratoActivationReplacementJournal
     Friend PreviousCode As String
     Friend PreviousBusiness As Guid
     Friend Related As New List(Of Guid)
-    Friend Existing As SilaActivationReplacementIntent
+    Friend Existing As VelratoActivationReplacementIntent
     Public BusinessId As Guid
-    Public Preflight As SilaActivationReplacementPreflight
+    Public Preflight As VelratoActivationReplacementPreflight
     Public NeedsConfirmation As Boolean
 End Class
 

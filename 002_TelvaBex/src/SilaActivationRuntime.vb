@@ -26,7 +26,7 @@ Partial Public Module SilaActivationRuntime
 
     Private _localDeviceBindingStatus As SilaDeviceBindingStatus
     Private Sub SaveModernLicenseStateCore(
-        state As SilaClientLicenseState,
+        state As VelratoClientLicenseState,
         activationCode As String,
         ownerName As String,
         deviceFingerprint As String,
@@ -45,7 +45,7 @@ Partial Public Module SilaActivationRuntime
 
             If Not state.IsSuccessful Then
                 Throw New InvalidOperationException(
-                SilaClientLicenseState.GetArabicResultMessage(state.ResultCode))
+                VelratoClientLicenseState.GetArabicResultMessage(state.ResultCode))
             End If
 
             If Not state.IsTrustworthyActiveSnapshot Then
@@ -77,7 +77,7 @@ Partial Public Module SilaActivationRuntime
                 "Activation response belongs to a different or unavailable device.")
             End If
 
-            If SilaClientLicenseState.ParseLicenseKind(state.LicenseKindText) =
+            If VelratoClientLicenseState.ParseLicenseKind(state.LicenseKindText) =
            SilaClientLicenseKind.Unknown Then
                 Throw New InvalidOperationException(
                 "Activation server returned an unsupported license kind.")
@@ -351,7 +351,7 @@ Partial Public Module SilaActivationRuntime
     row As DataRow,
     code As String,
     device As String,
-    app As String) As SilaLegacyLicenseTerms
+    app As String) As VelratoLegacyLicenseTerms
         If row Is Nothing Then Return Nothing
         ' Every listed column must exist and be non-null. One missing value rejects recovery.
         For Each col In {"ActivationCode", "User_Serial", "app_name",
@@ -380,7 +380,7 @@ Partial Public Module SilaActivationRuntime
            activationType <> "Trail Version" AndAlso
            activationType <> "Subscription" Then Return Nothing
 
-        Dim terms As New SilaLegacyLicenseTerms With {
+        Dim terms As New VelratoLegacyLicenseTerms With {
             .ActivationType = activationType,
             .Owner = Convert.ToString(row("username"))
         }
@@ -426,7 +426,7 @@ Partial Public Module SilaActivationRuntime
     End Function
 
     Private Sub SaveRecoveredLegacyActivation(
-    row As DataRow, terms As SilaLegacyLicenseTerms,
+    row As DataRow, terms As VelratoLegacyLicenseTerms,
     code As String, device As String, app As String, explicitReplacement As Boolean)
         ' The identity is checked again just before writing, because the server round trip
         ' happened in between. The device must be this machine and the app must be the configured
@@ -622,8 +622,8 @@ WHERE User_Serial=@UserSerial
     End Sub
 
     Private Sub SaveAuthoritativeStopState(
-    state As SilaClientLicenseState,
-    authority As SilaLicenseAuthorityDecision)
+    state As VelratoClientLicenseState,
+    authority As VelratoLicenseAuthorityDecision)
 
         If state Is Nothing Then
             Throw New ArgumentNullException(NameOf(state))
@@ -703,7 +703,7 @@ WHERE User_Serial=@UserSerial
     Private Function SaveConfirmedLicenseState(
     confirmedLicFlag As Boolean,
     moduleText As String,
-    authority As SilaLicenseAuthorityDecision) As Boolean
+    authority As VelratoLicenseAuthorityDecision) As Boolean
 
         If authority Is Nothing Then
             Throw New ArgumentNullException(NameOf(authority))
@@ -766,7 +766,7 @@ WHERE User_Serial=@UserSerial
     Private Function TrySaveCurrentLicenseSnapshot(
     confirmedLicFlag As Boolean,
     moduleText As String,
-    authority As SilaLicenseAuthorityDecision) As Boolean
+    authority As VelratoLicenseAuthorityDecision) As Boolean
 
         Try
             SaveCurrentLicenseSnapshot(

@@ -101,7 +101,7 @@ Public NotInheritable Class SilaAgentAccountingTools
         ' resolve the text as typed.
         If accText <> "" AndAlso SilaAssistantGateway.IsWebTurn Then accText = SilaAgentCoreTools.AccountTextForLegacy(accText, ctx)
         If accText <> "" Then
-            Dim accRes = SilaTreeResolver.Resolve(New SilaEntityRef("account") With {.Text = accText}, "account", ctx.LogContext)
+            Dim accRes = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = accText}, "account", ctx.LogContext)
             ' An account that does not resolve stops the tool rather than running with treeId 0.
             If accRes Is Nothing OrElse Not accRes.IsResolved Then
                 Return SilaAgentToolResult.Fail("الحساب غير محدد بدقة. استعمل find_account أولًا ثم أعد بالاسم الكامل.")
@@ -112,7 +112,7 @@ Public NotInheritable Class SilaAgentAccountingTools
         Dim treeCostId As Long = 0
         Dim costText = SilaAgentText.Str(args, "cost_center")
         If costText <> "" Then
-            Dim costRes = SilaCostCenterResolver.Resolve(New SilaEntityRef("cost_center") With {.Text = costText}, ctx.LogContext)
+            Dim costRes = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = costText}, ctx.LogContext)
             If costRes Is Nothing OrElse Not costRes.IsResolved Then
                 Return SilaAgentToolResult.Fail("مركز التكلفة غير محدد بدقة.")
             End If
@@ -485,13 +485,13 @@ Public NotInheritable Class SilaAgentAccountingTools
             Using SilaSqlExecutor.BeginCapturedReportRead(studio.Source)
                 Dim itemText = SilaAgentText.Str(args, "item")
                 If itemText <> "" Then
-                    Dim itemResolution = SilaItemResolver.Resolve(New SilaEntityRef("item") With {.Text = itemText}, ctx.LogContext)
+                    Dim itemResolution = SilaItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = itemText}, ctx.LogContext)
                     If itemResolution Is Nothing OrElse Not itemResolution.IsResolved Then Return SilaAgentToolResult.Fail("الصنف غير محدد بدقة. اكتب الاسم الكامل أو رقم الصنف.")
                     itemId = itemResolution.ResolvedEntity.Id.Value
                 End If
                 Dim storeText = SilaAgentText.Str(args, "store")
                 If storeText <> "" Then
-                    Dim storeResolution = SilaStoreResolver.Resolve(New SilaEntityRef("store") With {.Text = storeText}, ctx.LogContext)
+                    Dim storeResolution = SilaStoreResolver.Resolve(New VelratoEntityRef("store") With {.Text = storeText}, ctx.LogContext)
                     If storeResolution Is Nothing OrElse Not storeResolution.IsResolved Then Return SilaAgentToolResult.Fail("المخزن غير محدد بدقة. اكتب اسمه الكامل.")
                     storeId = storeResolution.ResolvedEntity.Id.Value
                 End If
@@ -535,7 +535,7 @@ Public NotInheritable Class SilaAgentAccountingTools
             If value <> "" Then
                 ' Each name must resolve on its own, so one unresolved name fails the whole
                 ' comparison.
-                Dim resolved = SilaCostCenterResolver.Resolve(New SilaEntityRef("cost_center") With {.Text = value}, ctx.LogContext)
+                Dim resolved = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = value}, ctx.LogContext)
                 If resolved Is Nothing OrElse Not resolved.IsResolved Then Return SilaAgentToolResult.Fail("مركز التكلفة غير محدد بدقة. اختر اسمه الكامل.")
                 costCenters.Add(CLng(resolved.ResolvedEntity.Id))
             End If
@@ -583,13 +583,13 @@ Public NotInheritable Class SilaAgentAccountingTools
             Using SilaSqlExecutor.BeginCapturedReportRead(studio.Source)
                 Dim itemText = SilaAgentText.Str(args, "item")
                 If itemText <> "" Then
-                    Dim itemResolution = SilaItemResolver.Resolve(New SilaEntityRef("item") With {.Text = itemText}, ctx.LogContext)
+                    Dim itemResolution = SilaItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = itemText}, ctx.LogContext)
                     If itemResolution Is Nothing OrElse Not itemResolution.IsResolved Then Return SilaAgentToolResult.Fail("الصنف غير محدد بدقة. اكتب الاسم الكامل أو رقم الصنف.")
                     itemId = itemResolution.ResolvedEntity.Id.Value
                 End If
                 Dim storeText = SilaAgentText.Str(args, "store")
                 If storeText <> "" Then
-                    Dim storeResolution = SilaStoreResolver.Resolve(New SilaEntityRef("store") With {.Text = storeText}, ctx.LogContext)
+                    Dim storeResolution = SilaStoreResolver.Resolve(New VelratoEntityRef("store") With {.Text = storeText}, ctx.LogContext)
                     If storeResolution Is Nothing OrElse Not storeResolution.IsResolved Then Return SilaAgentToolResult.Fail("المخزن غير محدد بدقة. اكتب اسمه الكامل.")
                     storeId = storeResolution.ResolvedEntity.Id.Value
                 End If
@@ -729,7 +729,7 @@ Public NotInheritable Class SilaAgentAccountingTools
     ''' throw ArgumentException. No caller here catches it, so the tool call fails with that
     ''' message.
     ''' </summary>
-    Private Shared Function NativeAnalysisChoice(context As SilaReportStudioContext, key As String, text As String) As Long
+    Private Shared Function NativeAnalysisChoice(context As VelratoReportStudioContext, key As String, text As String) As Long
         If String.IsNullOrWhiteSpace(text) Then Return 0
         Dim rows = SilaReportStudioEntityResolution.Choices(context, key, text, Nothing)
         If rows.Count <> 1 Then Throw New ArgumentException("الاختيار غير محدد بدقة. اكتب الاسم الكامل أو الرقم الظاهر في المنظومة.")
@@ -815,7 +815,7 @@ Public NotInheritable Class SilaAgentAccountingTools
         Dim treeCostId As Long = 0, projectId As Long = 0, fromBranch As Long = 0, toBranch As Long = 0
         Dim costText = SilaAgentText.Str(args, "cost_center")
         If costText <> "" Then
-            Dim costRes = SilaCostCenterResolver.Resolve(New SilaEntityRef("cost_center") With {.Text = costText}, ctx.LogContext)
+            Dim costRes = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = costText}, ctx.LogContext)
             If costRes Is Nothing OrElse Not costRes.IsResolved Then Return SilaAgentToolResult.Fail("مركز التكلفة غير محدد بدقة.")
             treeCostId = CLng(costRes.ResolvedEntity.Id)
         End If

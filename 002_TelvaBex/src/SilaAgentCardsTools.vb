@@ -156,7 +156,7 @@ Public NotInheritable Class SilaAgentCardsTools
             Return 0
         End If
         Dim resolution As SilaEntityResolutionResult =
-            SilaTreeResolver.Resolve(New SilaEntityRef("account") With {.Text = text}, "account", ctx.LogContext)
+            SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = text}, "account", ctx.LogContext)
         ' A resolved entity without an Id is not accepted. It falls through to the suggestion
         ' branch.
         If resolution IsNot Nothing AndAlso resolution.IsResolved AndAlso resolution.ResolvedEntity.Id.HasValue Then
@@ -167,7 +167,7 @@ Public NotInheritable Class SilaAgentCardsTools
             message = "NOT_FOUND: لا يوجد حساب يطابق «" & text & "»."
         Else
             Dim helper As New StringBuilder("AMBIGUOUS: اسأل المستخدم أي حساب يقصد:" & vbLf)
-            For Each suggestion As SilaSuggestionOption In resolution.Suggestions.Take(10)
+            For Each suggestion As VelratoSuggestionOption In resolution.Suggestions.Take(10)
                 helper.AppendLine("- " & suggestion.Label &
                     If(String.IsNullOrWhiteSpace(suggestion.SecondaryLabel), "", " (" & suggestion.SecondaryLabel & ")"))
             Next

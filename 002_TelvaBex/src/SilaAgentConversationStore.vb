@@ -39,7 +39,7 @@ Public NotInheritable Class SilaAgentConversationStore
     ''' <summary>
     ''' Keyed by chat id. Every access holds _syncRoot.
     ''' </summary>
-    Private Shared ReadOnly _fallback As New Dictionary(Of Long, List(Of SilaAiChatMessage))
+    Private Shared ReadOnly _fallback As New Dictionary(Of Long, List(Of VelratoAiChatMessage))
 
     Private Sub New()
     End Sub
@@ -82,7 +82,7 @@ Public NotInheritable Class SilaAgentConversationStore
         Dim context As New PromptContext()
         If Not IsReady() Then
             SyncLock _syncRoot
-                Dim inMemory As List(Of SilaAiChatMessage) = Nothing
+                Dim inMemory As List(Of VelratoAiChatMessage) = Nothing
                 ' The fallback supplies raw messages only. ConversationId stays 0, with no
                 ' summary, evidence or preferences.
                 If _fallback.TryGetValue(chatId, inMemory) AndAlso inMemory IsNot Nothing Then
@@ -135,11 +135,11 @@ Public NotInheritable Class SilaAgentConversationStore
                         Dim role As String = Convert.ToString(messages.Rows(row)("Role"), CultureInfo.InvariantCulture)
                         Dim text As String = Convert.ToString(messages.Rows(row)("Content"), CultureInfo.InvariantCulture)
                         If role = "user" Then
-                            context.Messages.Add(SilaAiChatMessage.FromUser(text))
+                            context.Messages.Add(VelratoAiChatMessage.FromUser(text))
                         Else
                             ' Cap the replayed assistant replies so resumed history
                             ' leaves room in the prompt for the new question.
-                            context.Messages.Add(SilaAiChatMessage.FromAssistant(SilaAgentText.Truncate(text, 1500)))
+                            context.Messages.Add(VelratoAiChatMessage.FromAssistant(SilaAgentText.Truncate(text, 1500)))
                         End If
                     Next
 
@@ -530,13 +530,13 @@ Public NotInheritable Class SilaAgentConversationStore
     ''' </summary>
     Private Shared Sub RememberFallback(chatId As Long, userText As String, assistantText As String)
         SyncLock _syncRoot
-            Dim history As List(Of SilaAiChatMessage) = Nothing
+            Dim history As List(Of VelratoAiChatMessage) = Nothing
             If Not _fallback.TryGetValue(chatId, history) OrElse history Is Nothing Then
-                history = New List(Of SilaAiChatMessage)
+                history = New List(Of VelratoAiChatMessage)
                 _fallback(chatId) = history
             End If
-            history.Add(SilaAiChatMessage.FromUser(userText))
-            history.Add(SilaAiChatMessage.FromAssistant(SilaAgentText.Truncate(assistantText, 1500)))
+            history.Add(VelratoAiChatMessage.FromUser(userText))
+            history.Add(VelratoAiChatMessage.FromAssistant(SilaAgentText.Truncate(assistantText, 1500)))
             While history.Count > PromptHistoryMessages
                 history.RemoveAt(0)
             End While
@@ -564,7 +564,7 @@ Public NotInheritable Class SilaAgentConversationStore
 
         Public Sub New()
             Summary = ""
-            Messages = New List(Of SilaAiChatMessage)()
+            Messages = New List(Of VelratoAiChatMessage)()
             Preferences = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
             ToolFacts = New List(Of String)()
             CompanyPreferences = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
@@ -576,7 +576,7 @@ Public NotInheritable Class SilaAgentConversationStore
         ''' </summary>
         Public Property ConversationId As Long
         Public Property Summary As String
-        Public Property Messages As List(Of SilaAiChatMessage)
+        Public Property Messages As List(Of VelratoAiChatMessage)
         Public Property Preferences As Dictionary(Of String, String)
         Public Property MessagesSinceSummary As Integer
         Public Property ToolFacts As List(Of String)

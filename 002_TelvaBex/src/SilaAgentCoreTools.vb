@@ -215,7 +215,7 @@ Public NotInheritable Class SilaAgentCoreTools
             q = choice.Name
         End If
 
-        Dim sample = New SilaEntityRef(kind) With {.Text = q}
+        Dim sample = New VelratoEntityRef(kind) With {.Text = q}
         Dim result As SilaEntityResolutionResult = Nothing
         Select Case kind
             Case "account"
@@ -276,10 +276,10 @@ Public NotInheritable Class SilaAgentCoreTools
         Return SilaAgentToolResult.Text(sb.ToString().Trim(), result.Suggestions.Count)
     End Function
 
-    Private Shared Function LookupAccountById(id As Integer, ctx As SilaAgentToolContext) As SilaEntityRef
+    Private Shared Function LookupAccountById(id As Integer, ctx As SilaAgentToolContext) As VelratoEntityRef
         If id <= 0 Then Return Nothing
         Try
-            Dim found As SilaEntityRef = SilaTreeResolver.LookupById(id, "account", If(ctx Is Nothing, Nothing, ctx.LogContext))
+            Dim found As VelratoEntityRef = SilaTreeResolver.LookupById(id, "account", If(ctx Is Nothing, Nothing, ctx.LogContext))
             If found Is Nothing OrElse Not found.Id.HasValue OrElse String.IsNullOrWhiteSpace(found.Name) Then Return Nothing
             Return found
         Catch
@@ -290,20 +290,20 @@ Public NotInheritable Class SilaAgentCoreTools
     ''' <summary>
     ''' حساب برقمه الداخلي إن وافق اسمُه الاسمَ المعطى، وإلا حساب كوده هذا الرقم بالاسم نفسه.
     ''' </summary>
-    Private Shared Function LookupAccountByLabel(name As String, number As Integer, ctx As SilaAgentToolContext) As SilaEntityRef
+    Private Shared Function LookupAccountByLabel(name As String, number As Integer, ctx As SilaAgentToolContext) As VelratoEntityRef
         ' The number is first tried as an internal id. If the name does not agree, it is treated
         ' as a visible account code. A code lookup is only attempted when a name is given, and it
         ' needs an exact code match plus an agreeing name.
         If number <= 0 Then Return Nothing
-        Dim byId As SilaEntityRef = LookupAccountById(number, ctx)
+        Dim byId As VelratoEntityRef = LookupAccountById(number, ctx)
         If byId IsNot Nothing Then
             If String.IsNullOrWhiteSpace(name) OrElse NamesAgree(name, byId.Name) Then Return byId
         End If
         If String.IsNullOrWhiteSpace(name) Then Return Nothing
         Try
             Dim codeText As String = number.ToString(CultureInfo.InvariantCulture)
-            Dim byCode As SilaEntityResolutionResult = SilaTreeResolver.Resolve(New SilaEntityRef("account") With {.Text = codeText}, "account", If(ctx Is Nothing, Nothing, ctx.LogContext))
-            Dim entity As SilaEntityRef = If(byCode Is Nothing OrElse Not byCode.IsResolved, Nothing, byCode.ResolvedEntity)
+            Dim byCode As SilaEntityResolutionResult = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = codeText}, "account", If(ctx Is Nothing, Nothing, ctx.LogContext))
+            Dim entity As VelratoEntityRef = If(byCode Is Nothing OrElse Not byCode.IsResolved, Nothing, byCode.ResolvedEntity)
             If entity IsNot Nothing AndAlso entity.Id.HasValue Then
                 If String.Equals(If(entity.Code, "").Trim(), codeText, StringComparison.Ordinal) AndAlso NamesAgree(name, entity.Name) Then Return entity
             End If
@@ -348,7 +348,7 @@ Public NotInheritable Class SilaAgentCoreTools
                 resolvedName = namedChoice.Name
                 If id <= 0 Then id = namedChoice.Id
             End If
-            Dim picked As SilaEntityRef = Nothing
+            Dim picked As VelratoEntityRef = Nothing
             If id > 0 Then
                 ' The id is tried first as an internal number and then as a visible code, and
                 ' either way it must agree with the given name. Passing the button name keeps
@@ -428,7 +428,7 @@ Public NotInheritable Class SilaAgentCoreTools
            Not Integer.TryParse(token.ToString().Trim(), NumberStyles.Integer, CultureInfo.InvariantCulture, number) OrElse number <= 0 Then Return 0
         Dim knownEntities As List(Of SilaAgentCommitments.Entity) = KnownAccountEntities(ctx)
         Dim numberText As String = number.ToString(CultureInfo.InvariantCulture)
-        Dim picked As SilaEntityRef = Nothing
+        Dim picked As VelratoEntityRef = Nothing
         ' رقم داخلي لحساب معروف في المحادثة يُؤخذ كما هو؛ وإلا فهو كود حساب أو رقم زر سابق
         ' فيُحسم مع اسمه.
         If knownEntities.Any(Function(e) e.Kind = "account" AndAlso e.Id = number) Then

@@ -114,7 +114,7 @@ Public NotInheritable Class SilaAgentKnowledgeTools
         ' If every word was filtered out, the whole query is used as the only word.
         If words.Count = 0 Then words.Add(q)
 
-        Dim scored As New List(Of Tuple(Of Integer, SilaPermissionDefinition))()
+        Dim scored As New List(Of Tuple(Of Integer, VelratoPermissionDefinition))()
         For Each p In SilaPermissionCatalog.All
             ' Only non-container Access entries are scored, so each screen is counted once.
             If p Is Nothing OrElse p.IsContainer OrElse Not String.Equals(p.ActionName, "Access", StringComparison.OrdinalIgnoreCase) Then Continue For
@@ -164,7 +164,7 @@ Public NotInheritable Class SilaAgentKnowledgeTools
         "شاشه", "ابغى", "اريد", "ابي", "سيلا", "النظام", "لي", "ممكن"
     }
 
-    Private Shared Function AccessText(ByVal ctx As SilaAgentToolContext, ByVal definition As SilaPermissionDefinition) As String
+    Private Shared Function AccessText(ByVal ctx As SilaAgentToolContext, ByVal definition As VelratoPermissionDefinition) As String
         If ctx Is Nothing OrElse ctx.Session Is Nothing Then Return "غير معروفة"
         ' Group 1 is reported as having access without checking any fields.
         If ctx.Session.GroupNo = 1 Then Return "متاحة (مدير)"

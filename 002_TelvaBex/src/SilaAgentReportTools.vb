@@ -279,7 +279,7 @@ Public NotInheritable Class SilaAgentReportTools
     End Function
 
     '''<summary>يبني طلب تقرير PDF للويب من مفتاح التقرير والفترة.</summary>
-    Friend Shared Function WebReportPdf(key As String, range As SilaPlanDateRange) As JObject
+    Friend Shared Function WebReportPdf(key As String, range As VelratoPlanDateRange) As JObject
         Dim reportKey As String = ""
         Dim parameters As New JObject()
         Dim periodSupported As Boolean = True
@@ -354,7 +354,7 @@ Public NotInheritable Class SilaAgentReportTools
                 Return accountText2
             End If
         End If
-        Dim resolved = SilaTreeResolver.Resolve(New SilaEntityRef("account") With {.Text = accountText2},
+        Dim resolved = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = accountText2},
                                                 "account", If(ctx Is Nothing, Nothing, ctx.LogContext))
         ' Only an exact match with a non-empty code replaces the text. Partial or ambiguous
         ' matches keep the user's text so it can be resolved later in the plan.
@@ -514,7 +514,7 @@ Public NotInheritable Class SilaAgentReportTools
             resolvedOutput)
     End Function
 
-    Friend Shared Function DescribeRange(range As SilaPlanDateRange) As String
+    Friend Shared Function DescribeRange(range As VelratoPlanDateRange) As String
         ' A missing range, or one with both ends blank, is shown as no period. If only one end
         ' is blank, it is still printed as is.
         If range Is Nothing OrElse (String.IsNullOrWhiteSpace(range.From) AndAlso String.IsNullOrWhiteSpace(range.To)) Then Return "بدون فترة"

@@ -87,7 +87,7 @@ Public NotInheritable Class SilaAgentText
         Return s = "true" OrElse s = "1" OrElse s = "yes"
     End Function
 
-    Public Shared Function ResolvePeriod(args As JObject, Optional defaultKind As String = "this_month") As SilaPlanDateRange
+    Public Shared Function ResolvePeriod(args As JObject, Optional defaultKind As String = "this_month") As VelratoPlanDateRange
         Dim fromS As String = Str(args, "from")
         Dim toS As String = Str(args, "to")
         Dim d1 As Date
@@ -100,25 +100,25 @@ Public NotInheritable Class SilaAgentText
             If d2 < d1 Then
                 Dim tmp As Date = d1 : d1 = d2 : d2 = tmp
             End If
-            Return New SilaPlanDateRange() With {.Kind = "custom", .From = d1.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture), .To = d2.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)}
+            Return New VelratoPlanDateRange() With {.Kind = "custom", .From = d1.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture), .To = d2.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)}
         End If
         Dim periodText As String = Str(args, "period_text")
         Dim kind As String = Str(args, "period").ToLowerInvariant()
-        If kind = "all" Then Return New SilaPlanDateRange()
+        If kind = "all" Then Return New VelratoPlanDateRange()
         ' A defaultKind of "all" also means no period, so it is tested again after the default
         ' is applied.
         If kind = "" AndAlso periodText = "" Then kind = defaultKind
-        If kind = "all" Then Return New SilaPlanDateRange()
+        If kind = "all" Then Return New VelratoPlanDateRange()
         Try
             ' If the resolver throws, the range keeps only Kind with no From or To, so
             ' PeriodDates falls back to its default dates.
-            Return SilaDateRangeResolver.Resolve(periodText, New SilaPlanDateRange() With {.Kind = kind}, Nothing)
+            Return SilaDateRangeResolver.Resolve(periodText, New VelratoPlanDateRange() With {.Kind = kind}, Nothing)
         Catch
-            Return New SilaPlanDateRange() With {.Kind = kind}
+            Return New VelratoPlanDateRange() With {.Kind = kind}
         End Try
     End Function
 
-    Public Shared Sub PeriodDates(range As SilaPlanDateRange, ByRef fromDate As Date, ByRef toDate As Date,
+    Public Shared Sub PeriodDates(range As VelratoPlanDateRange, ByRef fromDate As Date, ByRef toDate As Date,
                                   Optional defaultFromYearStart As Boolean = True)
         toDate = Date.Today
         ' The default start is the program year start, but only when it is not in the future.

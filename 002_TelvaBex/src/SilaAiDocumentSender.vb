@@ -886,7 +886,7 @@ Public NotInheritable Class SilaAiDocumentSender
         Dim phone = SMS_Sender.CleanSmsMobileNo(p.RecipientE164)
         ' Blocks until the SMS call finishes. Success means exactly one message sent. The first
         ' log row's note, if any, becomes the failure reason.
-        Dim sendResult = SMS_Sender.SendMelsavelSMSRowsAsync(New SilaSmsDebtRow() {New SilaSmsDebtRow With {.SMS_TreeName = p.AccountName, .SMS_MobileNo = phone, .SMS_CurrName = "", .SMS_CustomMessage = p.Message}}).GetAwaiter().GetResult()
+        Dim sendResult = SMS_Sender.SendMelsavelSMSRowsAsync(New VelratoSmsDebtRow() {New VelratoSmsDebtRow With {.SMS_TreeName = p.AccountName, .SMS_MobileNo = phone, .SMS_CurrName = "", .SMS_CustomMessage = p.Message}}).GetAwaiter().GetResult()
         If sendResult Is Nothing OrElse sendResult.SentCount <> 1 Then
             Dim reason = If(sendResult IsNot Nothing AndAlso sendResult.LogRows.Count > 0, If(sendResult.LogRows(0).Note, ""), "")
             Return SilaProcessResult.CreateFailure("لم تُرسل رسالة SMS" &

@@ -215,7 +215,7 @@ Public NotInheritable Class SilaAiDocumentTools
             index += 1
             Dim d As JObject = TryCast(tok, JObject)
             If d Is Nothing Then Return SilaAgentToolResult.Fail("المستند " & index.ToString(CultureInfo.InvariantCulture) & " ليس كائنًا.")
-            Dim kind As SilaAiDocKind = SilaAiDocumentRegistry.Find(SilaAgentText.Str(d, "kind"))
+            Dim kind As VelratoAiDocKind = SilaAiDocumentRegistry.Find(SilaAgentText.Str(d, "kind"))
             If kind Is Nothing Then Return SilaAgentToolResult.Fail("المستند " & index.ToString(CultureInfo.InvariantCulture) & ": نوع غير معروف «" & SilaAgentText.Str(d, "kind") & "».")
             If Not kind.Supported Then Return SilaAgentToolResult.Fail("المستند " & index.ToString(CultureInfo.InvariantCulture) & " («" & kind.Name & "»): " & kind.Reason)
             Dim row As New JObject From {{"index", index}, {"kind", kind.Kind}, {"source_ref", SilaAgentText.Str(d, "source_ref")}}
@@ -402,7 +402,7 @@ Public NotInheritable Class SilaAiDocumentTools
     End Function
 
     ''' <summary>تطبيع بند المستند بالمعرّفات وتطبيق شروط المستند المسبقة (توازن القيد، المخزن، طرفا التحويل). خطأ نصي أو فارغ.</summary>
-    Private Shared Function Normalize(kind As SilaAiDocKind, d As JObject, row As JObject, baseCurrency As Integer) As String
+    Private Shared Function Normalize(kind As VelratoAiDocKind, d As JObject, row As JObject, baseCurrency As Integer) As String
         Dim amount As Decimal = SilaAiTools.DecimalArg(d, "amount")
         Dim note As String = SilaAgentText.Truncate(SilaAgentText.Str(d, "note"), 480)
         ' تاريخ الورقة يُقبل صالحًا وليس في المستقبل
@@ -547,7 +547,7 @@ Public NotInheritable Class SilaAiDocumentTools
 
     ''' <summary>المستندات التي تُسجَّل بتاريخ الورقة (الفواتير ومستندات المخزون عدا الجرد والتصنيع).
     ''' غيرها تُسجَّل بتاريخ اليوم؛ تاريخ الورقة يُذكر في البيان مع تحذير.</summary>
-    Private Shared Function DatedKind(kind As SilaAiDocKind) As Boolean
+    Private Shared Function DatedKind(kind As VelratoAiDocKind) As Boolean
         ' Count and manufacturing memos are item documents that are still recorded with today's
         ' date.
         Return kind.HasItems AndAlso kind.DocumentType <> 24 AndAlso kind.DocumentType <> 14
@@ -572,7 +572,7 @@ Public NotInheritable Class SilaAiDocumentTools
 
     ''' <summary>يسعّر أصناف المستند كما تُسعّر الشاشة: سعر سيلا للدفتر هو الأصل، وسعر الورقة يُقبل بصلاحية
     ''' «تغيير السعر» أو للخدمة أو حين لا سعر في سيلا. نجاح = فارغ؛ وإلا نص الخطأ.</summary>
-    Private Shared Function PriceItems(cs As String, ctx As SilaAgentToolContext, kind As SilaAiDocKind, row As JObject, notes As StringBuilder) As String
+    Private Shared Function PriceItems(cs As String, ctx As SilaAgentToolContext, kind As VelratoAiDocKind, row As JObject, notes As StringBuilder) As String
         ' صلاحية «تغيير السعر عند البيع» تقبل أسعار الورقة
         Dim priceChange As Boolean = SilaAiAccess.Can(ctx.Session, "sales.changeprice.access")
         Dim accountId As Long = If(row("account_id") Is Nothing, 0L, CType(row, JToken).Value(Of Long)("account_id"))
@@ -649,7 +649,7 @@ Public NotInheritable Class SilaAiDocumentTools
     End Function
 
     ''' <summary>بطاقة ملخص الدفعة في مربع الرسالة: التفصيل بنص عادي (لا HTML).</summary>
-    Private Shared Function Describe(kind As SilaAiDocKind, row As JObject) As String
+    Private Shared Function Describe(kind As VelratoAiDocKind, row As JObject) As String
         Dim fmt = Function(v As Decimal) v.ToString("#,##0.###", CultureInfo.InvariantCulture)
         Dim sb As New StringBuilder("«" & kind.Name & "» — دفتر «" & CType(row, JToken).Value(Of String)("sheet_name") & "»")
         If kind.HasItems Then
@@ -747,7 +747,7 @@ Public NotInheritable Class SilaAiDocumentTools
     End Function
 
     ''' <summary>نوع العائلة للطباعة: فاتورة أو سند أو قيد أو سند مالي أو عد، أو لا شيء لغيرها.</summary>
-    Friend Shared Function PrintFamily(kind As SilaAiDocKind) As String
+    Friend Shared Function PrintFamily(kind As VelratoAiDocKind) As String
         If kind Is Nothing Then Return ""
         ' Count memos have items but print as a count, not as an invoice.
         If kind.HasItems AndAlso kind.DocumentType <> 24 Then Return "invoice"
@@ -762,7 +762,7 @@ Public NotInheritable Class SilaAiDocumentTools
 
     ''' <summary>يعرض ملف PDF لمستند حُفظ فعلًا (المنصّة تعرضه زرًّا مؤقتًا).
     ''' لا يُعرض إلا لمستند له دفتر ومعرّف محفوظان.</summary>
-    Friend Shared Sub RecordSavedDocumentPdf(kind As SilaAiDocKind, row As JObject)
+    Friend Shared Sub RecordSavedDocumentPdf(kind As VelratoAiDocKind, row As JObject)
         If kind Is Nothing OrElse row Is Nothing Then Return
         Dim family As String = PrintFamily(kind)
         If family = "" Then Return
@@ -855,7 +855,7 @@ Public NotInheritable Class SilaAiDocumentTools
             row("effect_id") = SilaAiWebDocumentRunner.StableEffectId(entry.DraftId, "line:" & CType(row, JToken).Value(Of Integer)("index").ToString(CultureInfo.InvariantCulture)).ToString("D")
             Dim rowState As String = CType(row, JToken).Value(Of String)("state") & ""
             Dim prefix As String = CType(row, JToken).Value(Of Integer)("index").ToString(CultureInfo.InvariantCulture) & ") "
-            Dim rowKind As SilaAiDocKind = SilaAiDocumentRegistry.Find(CType(row, JToken).Value(Of String)("kind"))
+            Dim rowKind As VelratoAiDocKind = SilaAiDocumentRegistry.Find(CType(row, JToken).Value(Of String)("kind"))
             ' الحفظ المباشر يعتمد ما يُعتمد عند حفظه في الشاشة
             Dim rowApprove As Boolean = approving OrElse (action = "native_save" AndAlso rowKind.PostedOnSave)
             ' This is true only for a confirm press on a manufacturing row that was saved and left
@@ -1111,7 +1111,7 @@ Public NotInheritable Class SilaAiDocumentTools
         Return savedLine & " لم تُعتمد: " & If(approveResult.Message = "", approveResult.Code, approveResult.Message)
     End Function
 
-    Private Shared Function Payload(cs As String, kind As SilaAiDocKind, row As JObject, approve As Boolean) As JObject
+    Private Shared Function Payload(cs As String, kind As VelratoAiDocKind, row As JObject, approve As Boolean) As JObject
         Dim result As New JObject From {{"version", "1"}, {"sheet_id", CType(row, JToken).Value(Of Long)("sheet_id")}}
         ' البيان كما في المسودة
         Dim note As String = CType(row, JToken).Value(Of String)("note")

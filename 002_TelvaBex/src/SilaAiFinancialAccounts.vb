@@ -35,7 +35,7 @@ Friend NotInheritable Class SilaAiFinancialAccounts
         Next
         Dim accountText = SilaAgentCoreTools.AccountTextForLegacy(SilaAgentText.Str(args, "account"), ctx)
         Dim account As SilaEntityResolutionResult =
-            SilaTreeResolver.Resolve(New SilaEntityRef("account") With {.Text = accountText}, "account", ctx.LogContext)
+            SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = accountText}, "account", ctx.LogContext)
         If account Is Nothing OrElse Not account.IsResolved OrElse account.ResolvedEntity Is Nothing _
                 OrElse Not account.ResolvedEntity.Id.HasValue Then _
             Return SilaAiFinancialReadPolicy.Unverified(
@@ -180,7 +180,7 @@ Friend NotInheritable Class SilaAiFinancialAccounts
             accountText = SilaAgentCoreTools.AccountTextForLegacy(accountText, ctx)
             Dim account =
                 SilaTreeResolver.Resolve(
-                    New SilaEntityRef("account") With {.Text = accountText}, "account", ctx.LogContext)
+                    New VelratoEntityRef("account") With {.Text = accountText}, "account", ctx.LogContext)
             If account Is Nothing OrElse Not account.IsResolved OrElse Not account.ResolvedEntity.Id.HasValue Then _
                 Return SilaAiFinancialReadPolicy.Unverified(
                     "مجموعة الحسابات غير محددة بدقة.")

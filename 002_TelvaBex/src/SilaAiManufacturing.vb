@@ -196,7 +196,7 @@ Friend NotInheritable Class SilaAiManufacturing
                         "SELECT TOP(1) DocumentNo FROM dbo.TblFatora WITH(UPDLOCK,HOLDLOCK) " &
                         "WHERE DocumentType=@s ORDER BY FatoraID DESC", "@s", sheetId),
                     Globalization.CultureInfo.InvariantCulture)
-                Dim sheetNo As String = SilaDocumentNumbering.NextOrClassic(
+                Dim sheetNo As String = VelratoDocumentNumbering.NextOrClassic(
                     c, tx, sheetId, TelvaBexModule.GetNextSerial(previousNo), Nothing)
                 ' An empty number falls back to the reserved invoice id.
                 If String.IsNullOrWhiteSpace(sheetNo) Then sheetNo = invoiceId.ToString(Globalization.CultureInfo.InvariantCulture)

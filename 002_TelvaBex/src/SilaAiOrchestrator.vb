@@ -241,7 +241,7 @@ Public NotInheritable Class SilaAiOrchestrator
 
                 Dim validReconciliationCallback As Boolean = False
                 If pendingPlanSession.Options IsNot Nothing Then
-                    For Each candidate As SilaSuggestionOption In pendingPlanSession.Options
+                    For Each candidate As VelratoSuggestionOption In pendingPlanSession.Options
                         If candidate IsNot Nothing AndAlso candidate.EntityId = entityId AndAlso String.Equals(candidate.EntityType, selectedType, StringComparison.OrdinalIgnoreCase) Then
                             validReconciliationCallback = True
                             Exit For
@@ -268,7 +268,7 @@ Public NotInheritable Class SilaAiOrchestrator
 
                 Dim validCostCallback As Boolean = False
                 If pendingPlanSession.Options IsNot Nothing Then
-                    For Each candidate As SilaSuggestionOption In pendingPlanSession.Options
+                    For Each candidate As VelratoSuggestionOption In pendingPlanSession.Options
                         If candidate IsNot Nothing AndAlso candidate.EntityId = entityId AndAlso String.Equals(candidate.EntityType, selectedType, StringComparison.OrdinalIgnoreCase) Then
                             validCostCallback = True
                             Exit For
@@ -295,7 +295,7 @@ Public NotInheritable Class SilaAiOrchestrator
 
                 Dim validInventoryAnalysis As Boolean = False
                 If pendingPlanSession.Options IsNot Nothing Then
-                    For Each candidate As SilaSuggestionOption In pendingPlanSession.Options
+                    For Each candidate As VelratoSuggestionOption In pendingPlanSession.Options
                         If candidate IsNot Nothing AndAlso candidate.EntityId = entityId AndAlso String.Equals(candidate.EntityType, selectedType, StringComparison.OrdinalIgnoreCase) Then
                             validInventoryAnalysis = True
                             Exit For
@@ -318,7 +318,7 @@ Public NotInheritable Class SilaAiOrchestrator
             If SilaReceiptEntryService.IsReceiptDraftPendingType(pendingPlanSession.PendingEntityType) Then
                 Dim validReceiptDraftCallback As Boolean = False
                 If pendingPlanSession.Options IsNot Nothing Then
-                    For Each candidate As SilaSuggestionOption In pendingPlanSession.Options
+                    For Each candidate As VelratoSuggestionOption In pendingPlanSession.Options
                         If candidate IsNot Nothing AndAlso candidate.EntityId = entityId AndAlso String.Equals(candidate.EntityType, selectedType, StringComparison.OrdinalIgnoreCase) Then
                             validReceiptDraftCallback = True
                             Exit For
@@ -341,7 +341,7 @@ Public NotInheritable Class SilaAiOrchestrator
             If SilaInvoiceEntryService.IsInvoiceDraftPendingType(pendingPlanSession.PendingEntityType) Then
                 Dim validInvoiceDraftCallback As Boolean = False
                 If pendingPlanSession.Options IsNot Nothing Then
-                    For Each candidate As SilaSuggestionOption In pendingPlanSession.Options
+                    For Each candidate As VelratoSuggestionOption In pendingPlanSession.Options
                         If candidate IsNot Nothing AndAlso candidate.EntityId = entityId AndAlso String.Equals(candidate.EntityType, selectedType, StringComparison.OrdinalIgnoreCase) Then
                             validInvoiceDraftCallback = True
                             Exit For
@@ -368,7 +368,7 @@ Public NotInheritable Class SilaAiOrchestrator
             If SilaInventoryCountService.IsInventoryCountPendingType(pendingPlanSession.PendingEntityType) Then
                 Dim validInventoryCountCallback As Boolean = False
                 If pendingPlanSession.Options IsNot Nothing Then
-                    For Each candidate As SilaSuggestionOption In pendingPlanSession.Options
+                    For Each candidate As VelratoSuggestionOption In pendingPlanSession.Options
                         If candidate IsNot Nothing AndAlso candidate.EntityId = entityId AndAlso String.Equals(candidate.EntityType, selectedType, StringComparison.OrdinalIgnoreCase) Then
                             validInventoryCountCallback = True
                             Exit For
@@ -391,7 +391,7 @@ Public NotInheritable Class SilaAiOrchestrator
             If SilaCashReconciliationService.IsCashReconciliationPendingType(pendingPlanSession.PendingEntityType) Then
                 Dim validCashDraftCallback As Boolean = False
                 If pendingPlanSession.Options IsNot Nothing Then
-                    For Each candidate As SilaSuggestionOption In pendingPlanSession.Options
+                    For Each candidate As VelratoSuggestionOption In pendingPlanSession.Options
                         If candidate IsNot Nothing AndAlso candidate.EntityId = entityId AndAlso String.Equals(candidate.EntityType, selectedType, StringComparison.OrdinalIgnoreCase) Then
                             validCashDraftCallback = True
                             Exit For
@@ -414,7 +414,7 @@ Public NotInheritable Class SilaAiOrchestrator
             If SilaJournalEntryService.IsJournalDraftPendingType(pendingPlanSession.PendingEntityType) Then
                 Dim validJournalDraftCallback As Boolean = False
                 If pendingPlanSession.Options IsNot Nothing Then
-                    For Each candidate As SilaSuggestionOption In pendingPlanSession.Options
+                    For Each candidate As VelratoSuggestionOption In pendingPlanSession.Options
                         If candidate IsNot Nothing AndAlso candidate.EntityId = entityId AndAlso String.Equals(candidate.EntityType, selectedType, StringComparison.OrdinalIgnoreCase) Then
                             validJournalDraftCallback = True
                             Exit For
@@ -437,7 +437,7 @@ Public NotInheritable Class SilaAiOrchestrator
             If SilaFinalReportService.IsFinalReportPendingType(pendingPlanSession.PendingEntityType) Then
                 Dim validFinalReportCallback As Boolean = False
                 If pendingPlanSession.Options IsNot Nothing Then
-                    For Each candidate As SilaSuggestionOption In pendingPlanSession.Options
+                    For Each candidate As VelratoSuggestionOption In pendingPlanSession.Options
                         If candidate IsNot Nothing AndAlso candidate.EntityId = entityId AndAlso String.Equals(candidate.EntityType, selectedType, StringComparison.OrdinalIgnoreCase) Then
                             validFinalReportCallback = True
                             Exit For
@@ -460,7 +460,7 @@ Public NotInheritable Class SilaAiOrchestrator
             If SilaTrialBalanceReportService.IsTrialBalancePendingType(pendingPlanSession.PendingEntityType) Then
                 Dim validTrialBalanceCallback As Boolean = False
                 If pendingPlanSession.Options IsNot Nothing Then
-                    For Each candidate As SilaSuggestionOption In pendingPlanSession.Options
+                    For Each candidate As VelratoSuggestionOption In pendingPlanSession.Options
                         If candidate IsNot Nothing AndAlso candidate.EntityId = entityId AndAlso String.Equals(candidate.EntityType, selectedType, StringComparison.OrdinalIgnoreCase) Then
                             validTrialBalanceCallback = True
                             Exit For
@@ -497,7 +497,7 @@ Public NotInheritable Class SilaAiOrchestrator
             Dim selectedLabel As String = ""
             Dim selectedOptionFound As Boolean = False
             If pendingPlanSession.Options IsNot Nothing Then
-                For Each candidate As SilaSuggestionOption In pendingPlanSession.Options
+                For Each candidate As VelratoSuggestionOption In pendingPlanSession.Options
                     If candidate IsNot Nothing AndAlso candidate.EntityId = entityId AndAlso String.Equals(candidate.EntityType, selectedType, StringComparison.OrdinalIgnoreCase) Then
                         selectedLabel = candidate.Label
                         selectedOptionFound = True
@@ -865,7 +865,7 @@ Public NotInheritable Class SilaAiOrchestrator
         Return ExecutePlan(chatId, normalizedPlan, logContext)
     End Function
 
-    Public Shared Function ProcessInvoiceItemsInputResponse(chatId As Long, payload As SilaInvoiceItemInputPayload, Optional resourceUse As SilaAiResourceUse = Nothing) As Task(Of TelegramResponse)
+    Public Shared Function ProcessInvoiceItemsInputResponse(chatId As Long, payload As VelratoInvoiceItemInputPayload, Optional resourceUse As SilaAiResourceUse = Nothing) As Task(Of TelegramResponse)
         If Not AuthorizeResourceUse(chatId, resourceUse) Then
             Return Task.FromResult(ResourceDeniedResponse())
         End If
@@ -904,7 +904,7 @@ Public NotInheritable Class SilaAiOrchestrator
         End Try
     End Function
 
-    Public Shared Function ProcessInventoryCountInputResponse(chatId As Long, payload As SilaInvoiceItemInputPayload, Optional resourceUse As SilaAiResourceUse = Nothing) As Task(Of TelegramResponse)
+    Public Shared Function ProcessInventoryCountInputResponse(chatId As Long, payload As VelratoInvoiceItemInputPayload, Optional resourceUse As SilaAiResourceUse = Nothing) As Task(Of TelegramResponse)
         If Not AuthorizeResourceUse(chatId, resourceUse) Then
             Return Task.FromResult(ResourceDeniedResponse())
         End If
@@ -979,7 +979,7 @@ Public NotInheritable Class SilaAiOrchestrator
         If Not IsAccountStatementPlan(resolvedPlan) Then Return False
         If resolvedPlan.Entities Is Nothing OrElse resolvedPlan.Entities.Account Is Nothing Then Return False
 
-        Dim accountRef As SilaEntityRef = resolvedPlan.Entities.Account
+        Dim accountRef As VelratoEntityRef = resolvedPlan.Entities.Account
         If Not accountRef.Id.HasValue OrElse accountRef.Id.Value <= 0 Then Return False
         If Not SilaTreeResolver.HasChildAccounts(accountRef.Id.Value, logContext) Then Return False
 
@@ -1457,7 +1457,7 @@ Public NotInheritable Class SilaAiOrchestrator
             plan.NeedsResolution = New List(Of String)()
         End If
         If plan.Ambiguities Is Nothing Then
-            plan.Ambiguities = New List(Of SilaPlanAmbiguity)()
+            plan.Ambiguities = New List(Of VelratoPlanAmbiguity)()
         End If
 
         Dim accountText As String = (If(clarificationText, "")).Trim()
@@ -1475,7 +1475,7 @@ Public NotInheritable Class SilaAiOrchestrator
         SynchronizeEntityFilters(plan, "account", accountText, 0)
     End Sub
 
-    Private Shared Sub SetEntityCandidate(entityRef As SilaEntityRef, value As String, matchMode As String)
+    Private Shared Sub SetEntityCandidate(entityRef As VelratoEntityRef, value As String, matchMode As String)
         If entityRef Is Nothing Then Return
 
         Dim cleanValue As String = (If(value, "")).Trim()
@@ -1600,11 +1600,11 @@ Public NotInheritable Class SilaAiOrchestrator
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
         plan.Entities.EnsureDefaults()
         If plan.NeedsResolution Is Nothing Then plan.NeedsResolution = New List(Of String)()
-        If plan.Ambiguities Is Nothing Then plan.Ambiguities = New List(Of SilaPlanAmbiguity)()
+        If plan.Ambiguities Is Nothing Then plan.Ambiguities = New List(Of VelratoPlanAmbiguity)()
 
         Dim cleanType As String = (If(entityType, "")).Trim().ToLowerInvariant()
         If IsSelectedEntityResolved(plan, cleanType, entityId) Then
-            Dim resolvedRef As SilaEntityRef = plan.Entities.GetRef(cleanType)
+            Dim resolvedRef As VelratoEntityRef = plan.Entities.GetRef(cleanType)
             Dim resolvedText As String = ""
             If resolvedRef IsNot Nothing Then
                 resolvedText = (If(resolvedRef.Name, "")).Trim()
@@ -1622,11 +1622,11 @@ Public NotInheritable Class SilaAiOrchestrator
             Return plan
         End If
 
-        Dim entityRef As SilaEntityRef = Nothing
+        Dim entityRef As VelratoEntityRef = Nothing
         If cleanType = "item" Then
             entityRef = SilaItemResolver.LookupById(entityId)
             If entityRef Is Nothing Then
-                entityRef = New SilaEntityRef("item") With {
+                entityRef = New VelratoEntityRef("item") With {
                     .Id = entityId,
                     .Name = (If(optionLabel, "")).Trim(),
                     .Text = (If(optionLabel, "")).Trim(),
@@ -1696,7 +1696,7 @@ Public NotInheritable Class SilaAiOrchestrator
 
         If plan Is Nothing OrElse plan.Entities Is Nothing Then Return False
 
-        Dim entityRef As SilaEntityRef = plan.Entities.GetRef(entityType)
+        Dim entityRef As VelratoEntityRef = plan.Entities.GetRef(entityType)
         Return IsResolvedEntityLocked(entityRef) AndAlso entityRef.Id.Value = entityId
     End Function
 
@@ -1731,7 +1731,7 @@ Public NotInheritable Class SilaAiOrchestrator
 
     Private Shared Sub EnsureCallbackFilter(plan As SilaQueryPlan, fieldName As String, operatorValue As String, value As String)
         If plan Is Nothing OrElse String.IsNullOrWhiteSpace(fieldName) Then Return
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
 
         For Each filter In plan.Filters
             If filter Is Nothing Then Continue For
@@ -1743,7 +1743,7 @@ Public NotInheritable Class SilaAiOrchestrator
             End If
         Next
 
-        plan.Filters.Add(New SilaPlanFilter() With {
+        plan.Filters.Add(New VelratoPlanFilter() With {
             .Field = fieldName,
             .Operator = If(operatorValue, "="),
             .Value = If(value, ""),
@@ -1791,12 +1791,12 @@ Public NotInheritable Class SilaAiOrchestrator
         If plan Is Nothing Then Return
 
         If plan.NeedsResolution Is Nothing Then plan.NeedsResolution = New List(Of String)()
-        If plan.Ambiguities Is Nothing Then plan.Ambiguities = New List(Of SilaPlanAmbiguity)()
+        If plan.Ambiguities Is Nothing Then plan.Ambiguities = New List(Of VelratoPlanAmbiguity)()
 
         plan.FollowupMode = "none"
 
         If entityType <> "" AndAlso entityId > 0 AndAlso plan.Entities IsNot Nothing Then
-            Dim entityRef As SilaEntityRef = plan.Entities.GetRef(entityType)
+            Dim entityRef As VelratoEntityRef = plan.Entities.GetRef(entityType)
             If entityRef IsNot Nothing Then
                 MarkResolvedEntityFinal(entityRef, "")
             End If
@@ -1824,21 +1824,21 @@ Public NotInheritable Class SilaAiOrchestrator
         If plan Is Nothing Then Return
 
         If plan.NeedsResolution Is Nothing Then plan.NeedsResolution = New List(Of String)()
-        If plan.Ambiguities Is Nothing Then plan.Ambiguities = New List(Of SilaPlanAmbiguity)()
+        If plan.Ambiguities Is Nothing Then plan.Ambiguities = New List(Of VelratoPlanAmbiguity)()
 
         RemoveNeedResolution(plan, entityType)
         plan.Ambiguities.Clear()
         plan.FollowupMode = "none"
     End Sub
 
-    Private Shared Function IsResolvedEntityLocked(entityRef As SilaEntityRef) As Boolean
+    Private Shared Function IsResolvedEntityLocked(entityRef As VelratoEntityRef) As Boolean
         If entityRef Is Nothing Then Return False
         If Not entityRef.Id.HasValue OrElse entityRef.Id.Value <= 0 Then Return False
 
         Return entityRef.Resolved
     End Function
 
-    Private Shared Sub MarkResolvedEntityFinal(entityRef As SilaEntityRef, optionLabel As String)
+    Private Shared Sub MarkResolvedEntityFinal(entityRef As VelratoEntityRef, optionLabel As String)
         If entityRef Is Nothing Then Return
 
         If String.IsNullOrWhiteSpace(entityRef.Name) Then
@@ -1891,7 +1891,7 @@ Public NotInheritable Class SilaAiOrchestrator
         Return String.Equals(If(plan.Domain, ""), "accounts", StringComparison.OrdinalIgnoreCase)
     End Function
 
-    Private Shared Sub ClearEntity(entityRef As SilaEntityRef)
+    Private Shared Sub ClearEntity(entityRef As VelratoEntityRef)
         If entityRef Is Nothing Then Return
         entityRef.Text = ""
         entityRef.Name = ""

@@ -106,7 +106,7 @@ Public NotInheritable Class SilaAiQuotaService
     ' -------------------------------------------------------------------------
 
     Public Shared Function GetClientQuotaSettings(Optional clientId As String = "",
-                                                  Optional logContext As SilaAiLogContext = Nothing) As SilaAiQuotaSettings
+                                                  Optional logContext As SilaAiLogContext = Nothing) As VelratoAiQuotaSettings
         Dim effectiveClientId As String = ResolveEffectiveClientId(clientId)
         Dim cs As String = SilaSchemaCatalog.GetConnectionString()
         EnsureSchema(cs)
@@ -127,7 +127,7 @@ Public NotInheritable Class SilaAiQuotaService
 
                 Using dr As SqlDataReader = cmd.ExecuteReader()
                     If dr.Read() Then
-                        Return New SilaAiQuotaSettings With {
+                        Return New VelratoAiQuotaSettings With {
                                     .ClientID = Convert.ToString(dr("ClientID")),
                                     .DailyUsdLimit = SafeDecimal(dr("DailyUsdLimit"), DefaultDailyUsdLimit),
                                     .MonthlyUsdLimit = monthlyUsdLimit,
@@ -141,7 +141,7 @@ Public NotInheritable Class SilaAiQuotaService
             End Using
         End Using
 
-        Return New SilaAiQuotaSettings With {
+        Return New VelratoAiQuotaSettings With {
             .ClientID = effectiveClientId,
             .DailyUsdLimit = DefaultDailyUsdLimit,
             .MonthlyUsdLimit = DefaultMonthlyUsdLimit,
@@ -224,10 +224,10 @@ Public NotInheritable Class SilaAiQuotaService
         End Try
     End Function
 
-    Public Shared Function EffectiveLimits(settings As SilaAiQuotaSettings,
-                                           Optional tier As String = Nothing) As SilaAiQuotaLimits
+    Public Shared Function EffectiveLimits(settings As VelratoAiQuotaSettings,
+                                           Optional tier As String = Nothing) As VelratoAiQuotaLimits
         ' With no settings, the monthly value is 0, and the check below turns it into 15.
-        Dim s As SilaAiQuotaSettings = If(settings, New SilaAiQuotaSettings With {.DailyUsdLimit = DefaultDailyUsdLimit})
+        Dim s As VelratoAiQuotaSettings = If(settings, New VelratoAiQuotaSettings With {.DailyUsdLimit = DefaultDailyUsdLimit})
         Dim t As String = If(tier, ResolveTier())
 
         Dim dLimit As Decimal = If(s.DailyUsdLimit > 0D, s.DailyUsdLimit, DefaultDailyUsdLimit)
@@ -268,14 +268,14 @@ Public NotInheritable Class SilaAiQuotaService
             ' or 0 gives 100.
             Dim hardMonthly As Decimal = If(s.MonthlyUsdLimit > 0D AndAlso s.MonthlyUsdLimit < DefaultMonthlyUsdLimit, s.MonthlyUsdLimit, gw.MonthlyCap)
 
-            Return New SilaAiQuotaLimits With {
+            Return New VelratoAiQuotaLimits With {
             .Tier = t,
             .DailyUsd = gw.DailyCap,
             .MonthlyUsd = hardMonthly
         }
         End If
 
-        Return New SilaAiQuotaLimits With {.Tier = t, .DailyUsd = dLimit, .MonthlyUsd = mLimit}
+        Return New VelratoAiQuotaLimits With {.Tier = t, .DailyUsd = dLimit, .MonthlyUsd = mLimit}
     End Function
 
     ''' <summary>سقوف الجلسة/اليوم/الشهر الافتراضية للباقات عندما تستخدم الشركة المفتاح المدمج.</summary>
@@ -293,12 +293,12 @@ Public NotInheritable Class SilaAiQuotaService
         End Select
     End Function
 
-    Public Shared Function GetSnapshot(Optional clientId As String = "") As SilaAiQuotaSnapshot
+    Public Shared Function GetSnapshot(Optional clientId As String = "") As VelratoAiQuotaSnapshot
         Try
-            Dim settings As SilaAiQuotaSettings = GetClientQuotaSettings(clientId, Nothing)
+            Dim settings As VelratoAiQuotaSettings = GetClientQuotaSettings(clientId, Nothing)
             ' This creates today's usage row as a side effect.
-            Dim usage As SilaAiDailyUsage = GetOrCreateTodayUsage(clientId, Nothing)
-            Dim snap As New SilaAiQuotaSnapshot With {
+            Dim usage As VelratoAiDailyUsage = GetOrCreateTodayUsage(clientId, Nothing)
+            Dim snap As New VelratoAiQuotaSnapshot With {
                 .Limits = EffectiveLimits(settings, Nothing),
                 .DayCostUsd = usage.TotalCostUsd,
                 .MonthCostUsd = GetMonthCostUsd(clientId)
@@ -313,7 +313,7 @@ Public NotInheritable Class SilaAiQuotaService
         End Try
     End Function
 
-    Public Shared Function BlockedScopeOf(limits As SilaAiQuotaLimits,
+    Public Shared Function BlockedScopeOf(limits As VelratoAiQuotaLimits,
                                           dayCost As Decimal, monthCost As Decimal) As String
         If limits Is Nothing Then Return ""
         ' The month is checked before the day, so "month" wins when both limits are hit. Using >=
@@ -324,7 +324,7 @@ Public NotInheritable Class SilaAiQuotaService
     End Function
 
     Public Shared Function GetOrCreateTodayUsage(Optional clientId As String = "",
-                                                 Optional logContext As SilaAiLogContext = Nothing) As SilaAiDailyUsage
+                                                 Optional logContext As SilaAiLogContext = Nothing) As VelratoAiDailyUsage
         Dim effectiveClientId As String = ResolveEffectiveClientId(clientId)
         Dim cs As String = SilaSchemaCatalog.GetConnectionString()
         EnsureSchema(cs)
@@ -343,7 +343,7 @@ Public NotInheritable Class SilaAiQuotaService
 
                 Using dr As SqlDataReader = cmd.ExecuteReader()
                     If dr.Read() Then
-                        Return New SilaAiDailyUsage With {
+                        Return New VelratoAiDailyUsage With {
                                     .ID = SafeLong(dr("ID")),
                                     .ClientID = Convert.ToString(dr("ClientID")),
                                     .UsageDate = SafeDateTime(dr("UsageDate"), Date.Today),
@@ -360,7 +360,7 @@ Public NotInheritable Class SilaAiQuotaService
             End Using
         End Using
 
-        Return New SilaAiDailyUsage With {
+        Return New VelratoAiDailyUsage With {
             .ClientID = effectiveClientId,
             .UsageDate = Date.Today
         }
@@ -372,32 +372,32 @@ Public NotInheritable Class SilaAiQuotaService
         ' Each call runs a full evaluation, including database reads and, when blocked, a
         ' usage-log insert. Calling this and ShouldForceLiteOnly for the same request evaluates
         ' twice.
-        Dim d As SilaAiQuotaDecision = EvaluateExecution(clientId, logContext, userQuestion)
+        Dim d As VelratoAiQuotaDecision = EvaluateExecution(clientId, logContext, userQuestion)
         Return d IsNot Nothing AndAlso d.CanExecute
     End Function
 
     Public Shared Function ShouldForceLiteOnly(Optional clientId As String = "",
                                                Optional logContext As SilaAiLogContext = Nothing,
                                                Optional userQuestion As String = "") As Boolean
-        Dim d As SilaAiQuotaDecision = EvaluateExecution(clientId, logContext, userQuestion)
+        Dim d As VelratoAiQuotaDecision = EvaluateExecution(clientId, logContext, userQuestion)
         Return d IsNot Nothing AndAlso d.CanExecute AndAlso d.IsLiteOnly
     End Function
 
     Public Shared Function EvaluateExecution(Optional clientId As String = "",
                                              Optional logContext As SilaAiLogContext = Nothing,
-                                             Optional userQuestion As String = "") As SilaAiQuotaDecision
+                                             Optional userQuestion As String = "") As VelratoAiQuotaDecision
         Dim effectiveClientId As String = ResolveEffectiveClientId(clientId)
         Try
-            Dim settings As SilaAiQuotaSettings = GetClientQuotaSettings(effectiveClientId, logContext)
-            Dim usage As SilaAiDailyUsage = GetOrCreateTodayUsage(effectiveClientId, logContext)
-            Dim limits As SilaAiQuotaLimits = EffectiveLimits(settings, Nothing)
+            Dim settings As VelratoAiQuotaSettings = GetClientQuotaSettings(effectiveClientId, logContext)
+            Dim usage As VelratoAiDailyUsage = GetOrCreateTodayUsage(effectiveClientId, logContext)
+            Dim limits As VelratoAiQuotaLimits = EffectiveLimits(settings, Nothing)
             Dim dailyLimitUsd As Decimal = limits.DailyUsd
             Dim monthlyCostUsd As Decimal = GetMonthCostUsd(effectiveClientId)
             ' Settings read from the table are already clamped, so clamping again only matters for
             ' settings built elsewhere.
             Dim thresholdPercent As Integer = ClampThreshold(settings.LiteOnlyThresholdPercent)
 
-            Dim decision As New SilaAiQuotaDecision With {
+            Dim decision As New VelratoAiQuotaDecision With {
                 .ClientID = effectiveClientId,
                 .Settings = settings,
                 .Usage = usage,
@@ -462,7 +462,7 @@ Public NotInheritable Class SilaAiQuotaService
         Catch ex As Exception
             ' Settings, Usage and Limits stay Nothing here, so callers must check FailureReason or
             ' null before reading them.
-            Return New SilaAiQuotaDecision With {
+            Return New VelratoAiQuotaDecision With {
                 .ClientID = effectiveClientId,
                 .CanExecute = False,
                 .IsBlocked = True,
@@ -784,7 +784,7 @@ Public NotInheritable Class SilaAiQuotaService
     End Sub
 
     Private Shared Sub LogBlockedDecision(logContext As SilaAiLogContext,
-                                          decision As SilaAiQuotaDecision,
+                                          decision As VelratoAiQuotaDecision,
                                           reason As String)
     End Sub
 

@@ -3,8 +3,8 @@
 ''' front instead of opening a second one.
 ''' </summary>
 Public NotInheritable Class SilaArchiveAudioLauncher
-    Public Shared Function Open(source As SilaArchiveCenterStore,
-                                reference As SilaArchiveFileRef, group As String, caption As String,
+    Public Shared Function Open(source As VelratoArchiveCenterStore,
+                                reference As VelratoArchiveFileRef, group As String, caption As String,
                                 owner As Form, Optional service As MedicalServiceContext = Nothing) As FrmArchiveAudio
         Dim current = FrmArchiveAudio.Current
         If current IsNot Nothing Then
@@ -17,13 +17,13 @@ Public NotInheritable Class SilaArchiveAudioLauncher
         If reference Is Nothing OrElse reference.DocumentID <= 0 Then Throw New InvalidOperationException("اختر مجلدًا عامًا أو سجلًا محفوظًا أولًا.")
         ' Authorization and the store use this separate copy of the reference fields, not the
         ' caller's object.
-        Dim coreReference = New SilaArchiveFileRef With {.Storage = reference.Storage, .DocumentID = reference.DocumentID, .DocumentType = reference.DocumentType, .FileID = reference.FileID, .SourceKey = reference.SourceKey, .ServiceID = reference.ServiceID}
+        Dim coreReference = New VelratoArchiveFileRef With {.Storage = reference.Storage, .DocumentID = reference.DocumentID, .DocumentType = reference.DocumentType, .FileID = reference.FileID, .SourceKey = reference.SourceKey, .ServiceID = reference.ServiceID}
         If service Is Nothing AndAlso reference.ServiceID <> Guid.Empty Then service = MedicalServiceExecutionService.LoadContext(source.ConnectionString, reference.ServiceID, source.UserID)
-        Dim currentService = service, session = SilaSessionContext.Current
+        Dim currentService = service, session = VelratoSessionContext.Current
         Dim authorize As Action(Of SqlClient.SqlConnection, SqlClient.SqlTransaction, String) =
             Sub(c, tx, action)
                 ' The session seen at open time must still be the current one, or the check fails.
-                If Not Object.ReferenceEquals(session, SilaSessionContext.Current) Then Throw New UnauthorizedAccessException("تغيرت جلسة المستخدم أو الشركة.")
+                If Not Object.ReferenceEquals(session, VelratoSessionContext.Current) Then Throw New UnauthorizedAccessException("تغيرت جلسة المستخدم أو الشركة.")
                 ' Service recordings are authorized against the medical service. All others are
                 ' authorized against the archive reference.
                 If currentService IsNot Nothing Then
@@ -48,13 +48,13 @@ Public NotInheritable Class SilaArchiveAudioLauncher
         If definition IsNot Nothing Then store.SourceKey = definition.Key
         ' The byte limit is 100 MiB (104857600 = 100 × 1048576) for archive recordings and 20 MiB
         ' (20971520) for service recordings.
-        Dim draft = New SilaAudioDraft With {.CompanyKey = SilaAudioDraft.CompanyIdentity(source.ConnectionString), .UserID = source.UserID, .Storage = CInt(coreReference.Storage), .DocumentID = coreReference.DocumentID, .DocumentType = coreReference.DocumentType, .ServiceID = If(currentService Is Nothing, Guid.Empty, currentService.MedicalServiceID), .GroupName = SilaArchiveGroups.Normalize(group), .ByteLimit = If(currentService Is Nothing, 104857600L, 20971520L)}
+        Dim draft = New VelratoAudioDraft With {.CompanyKey = VelratoAudioDraft.CompanyIdentity(source.ConnectionString), .UserID = source.UserID, .Storage = CInt(coreReference.Storage), .DocumentID = coreReference.DocumentID, .DocumentType = coreReference.DocumentType, .ServiceID = If(currentService Is Nothing, Guid.Empty, currentService.MedicalServiceID), .GroupName = SilaArchiveGroups.Normalize(group), .ByteLimit = If(currentService Is Nothing, 104857600L, 20971520L)}
         Dim form = New FrmArchiveAudio
         form.Configure(draft, caption & " / " & If(draft.GroupName = "", "بدون مجموعة", draft.GroupName), precheck, Function(recording) As Long
                                                                                                                        ' The form can stay open for a long time, so the
                                                                                                                        ' session and permissions are checked again when the
                                                                                                                        ' user saves.
-                                                                                                                       recording.SessionGuard = Sub() If Not Object.ReferenceEquals(session, SilaSessionContext.Current) Then Throw New UnauthorizedAccessException("تغيرت جلسة التسجيل.")
+                                                                                                                       recording.SessionGuard = Sub() If Not Object.ReferenceEquals(session, VelratoSessionContext.Current) Then Throw New UnauthorizedAccessException("تغيرت جلسة التسجيل.")
                                                                                                                        precheck()
                                                                                                                        source.EnsureSchema()
                                                                                                                        SilaArchiveAudioStore.Ensure(source.ConnectionString)

@@ -24,7 +24,7 @@ Public NotInheritable Class SilaArchiveAudioStore
         End Using
     End Sub
 
-    Public Shared Sub Validate(draft As SilaAudioDraft)
+    Public Shared Sub Validate(draft As VelratoAudioDraft)
         If draft.RequestID = Guid.Empty OrElse draft.DocumentID <= 0 Then Throw New ArgumentException("هوية التسجيل أو السجل غير صحيحة.")
         If String.IsNullOrWhiteSpace(draft.Title) OrElse draft.Title.Length > 240 OrElse draft.Description.Length > 2000 Then _
             Throw New ArgumentException("العنوان مطلوب بحد 240 حرفًا والوصف بحد 2000 حرف.")
@@ -48,7 +48,7 @@ Public NotInheritable Class SilaArchiveAudioStore
     ''' the transaction ends. Returns 0 when no row exists yet. Otherwise returns the earlier
     ''' FileID.
     ''' </summary>
-    Friend Shared Function Receipt(c As SqlConnection, tx As SqlTransaction, draft As SilaAudioDraft) As Long
+    Friend Shared Function Receipt(c As SqlConnection, tx As SqlTransaction, draft As VelratoAudioDraft) As Long
         Using lockCmd = SilaArchiveSql.ArchiveCommand(c, tx, "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource=@key,@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=15000; IF @r<0 THROW 51000,N'طلب التسجيل مشغول',1;", "@key", "Sila:AudioSave:" & draft.RequestID.ToString("N")) : lockCmd.ExecuteNonQuery() : End Using
         Using cmd = SilaArchiveSql.ArchiveCommand(c, tx, "SELECT StorageKind,FileID,SaveUser,ContentHash,DocumentID,DocumentType,ServiceID FROM dbo.TblArchiveAudio WHERE RequestID=@request", "@request", draft.RequestID)
             Using reader = cmd.ExecuteReader()
@@ -65,7 +65,7 @@ Public NotInheritable Class SilaArchiveAudioStore
     ''' Writes the audio row and its metadata in the caller's transaction. The session is checked
     ''' once more just before writing.
     ''' </summary>
-    Friend Shared Sub Complete(c As SqlConnection, tx As SqlTransaction, draft As SilaAudioDraft, id As Long)
+    Friend Shared Sub Complete(c As SqlConnection, tx As SqlTransaction, draft As VelratoAudioDraft, id As Long)
         If draft.SessionGuard IsNot Nothing Then draft.SessionGuard()
         ' RevisionID is always Guid.Empty, so each storage kind and file can have only one audio
         ' row.
@@ -75,13 +75,13 @@ Public NotInheritable Class SilaArchiveAudioStore
         Using meta = SilaArchiveSql.ArchiveCommand(c, tx, "INSERT dbo.TblArchiveFileMetadata(StorageKind,FileID,Title,Description,NormalizedText,EditUser) VALUES(@storage,@file,@title,@description,@normalized,@user)", "@storage", draft.Storage, "@file", id, "@title", draft.Title.Trim(), "@description", draft.Description, "@normalized", SilaArchiveSearchText.Normalize(draft.Title & " " & draft.Description), "@user", draft.UserID) : meta.ExecuteNonQuery() : End Using
     End Sub
 
-    Public Shared Function SaveRecording(store As SilaArchiveStore, draft As SilaAudioDraft, Optional service As MedicalServiceContext = Nothing) As Long
+    Public Shared Function SaveRecording(store As SilaArchiveStore, draft As VelratoAudioDraft, Optional service As MedicalServiceContext = Nothing) As Long
         If draft.SessionGuard IsNot Nothing Then draft.SessionGuard()
         Validate(draft)
         ' A service ID and a service context must both be present or both be absent.
         If (draft.ServiceID <> Guid.Empty) <> (service IsNot Nothing) Then Throw New UnauthorizedAccessException("تسجيل الخدمة يتطلب مسار الخدمة المحمي.")
         ' The store and the draft must refer to the same document, storage, user and company.
-        If store.DocumentID <> draft.DocumentID OrElse store.DocumentType <> draft.DocumentType OrElse store.StorageKind <> draft.Storage OrElse store.UserForReview <> draft.UserID OrElse SilaAudioDraft.CompanyIdentity(store.ConnectionStringForReview) <> draft.CompanyKey Then Throw New UnauthorizedAccessException("تغير سياق التسجيل.")
+        If store.DocumentID <> draft.DocumentID OrElse store.DocumentType <> draft.DocumentType OrElse store.StorageKind <> draft.Storage OrElse store.UserForReview <> draft.UserID OrElse VelratoAudioDraft.CompanyIdentity(store.ConnectionStringForReview) <> draft.CompanyKey Then Throw New UnauthorizedAccessException("تغير سياق التسجيل.")
         ' Characters not allowed in file names become underscores, so "a/b" becomes "a_b".
         Dim title = draft.Title.Trim() : For Each ch In Path.GetInvalidFileNameChars() : title = title.Replace(ch, "_"c) : Next
         Dim entry = New SilaArchiveEntry With {.FileName = title & ".m4a", .FileType = ".m4a", .FileGroup = draft.GroupName, .LocalPath = draft.AudioPath, .PreparationChosen = True}

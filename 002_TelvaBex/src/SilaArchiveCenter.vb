@@ -6,9 +6,9 @@ Imports System.Data.SqlClient
 ''' the reference in File.
 ''' </summary>
 Public Class SilaArchiveCenterRow
-  Inherits SilaArchiveFileRef
+  Inherits VelratoArchiveFileRef
 
-  Public ReadOnly File As SilaArchiveFileRef
+  Public ReadOnly File As VelratoArchiveFileRef
   Public Property Thumbnail As Image
   Public Property ThumbnailLoaded As Boolean
   Public ReadOnly Property TileDescription As String
@@ -22,10 +22,10 @@ Public Class SilaArchiveCenterRow
     End Get
   End Property
 
-  Public Sub New(reference As SilaArchiveFileRef)
+  Public Sub New(reference As VelratoArchiveFileRef)
     File = reference
     ' Only writable public properties are assigned. Read-only ones keep their defaults.
-    For Each prop In GetType(SilaArchiveFileRef).GetProperties().Where(Function(p) p.CanWrite)
+    For Each prop In GetType(VelratoArchiveFileRef).GetProperties().Where(Function(p) p.CanWrite)
       prop.SetValue(Me, prop.GetValue(reference))
     Next
   End Sub

@@ -8,11 +8,11 @@ Public NotInheritable Class SilaArchiveCenterRuntime
         Return GlobalVariables.FormAccess("الأرشيف الالكتروني", False)
     End Function
 
-    Public Shared Function CreateStore() As SilaArchiveCenterStore
+    Public Shared Function CreateStore() As VelratoArchiveCenterStore
         Dim source = SilaDocumentClassificationRuntime.DisplaySource(MedicalClinicalSql.ConnectionString())
         Dim user = MedicalClinicalSql.UserNo()
-        Dim session = SilaSessionContext.Current
-        Return New SilaArchiveCenterStore(
+        Dim session = VelratoSessionContext.Current
+        Return New VelratoArchiveCenterStore(
             source,
             user,
             Function(name) SilaModuleAccessService.PermissionAvailable(name) AndAlso SilaModuleAccessService.PermissionLicenseAllowed(name, False),
@@ -20,7 +20,7 @@ Public NotInheritable Class SilaArchiveCenterRuntime
                 ' The session, user and source were captured when the store was created, so this
                 ' reference comparison fails once SilaSessionContext.Current has been replaced,
                 ' even if the new session has the same user.
-                If session IsNot SilaSessionContext.Current Then Throw New UnauthorizedAccessException("انتهت جلسة الأرشيف؛ افتحه من جديد.")
+                If session IsNot VelratoSessionContext.Current Then Throw New UnauthorizedAccessException("انتهت جلسة الأرشيف؛ افتحه من جديد.")
                 ' The source is compared ordinally to the value captured at creation, so a company
                 ' switch that changes the connection string makes this store unusable.
                 If MedicalClinicalSql.UserNo() <> user OrElse
@@ -67,7 +67,7 @@ Public NotInheritable Class SilaArchiveCenterRuntime
         End Try
     End Function
 
-    Public Shared Sub OpenOriginal(store As SilaArchiveCenterStore, reference As SilaArchiveFileRef, owner As Form)
+    Public Shared Sub OpenOriginal(store As VelratoArchiveCenterStore, reference As VelratoArchiveFileRef, owner As Form)
         Dim file = store.ReadFile(reference, SilaArchiveFolderRights.View)
         ' Files in general storage have no source document to open.
         If file.Storage = SilaArchiveStorageKind.General Then Throw New InvalidOperationException("الملف العام مستقل عن المستندات.")

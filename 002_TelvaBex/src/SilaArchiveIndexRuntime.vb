@@ -37,7 +37,7 @@ Public NotInheritable Class SilaArchiveIndexRuntime
         Return ((Environment.TickCount And &HFFFFFFFFL) - input.Tick + &H100000000L) Mod &H100000000L
     End Function
 
-    Public Shared Sub Start(ByVal store As SilaArchiveCenterStore)
+    Public Shared Sub Start(ByVal store As VelratoArchiveCenterStore)
         If store Is Nothing Then Return
         SyncLock running
             If Not hooked Then
@@ -53,7 +53,7 @@ Public NotInheritable Class SilaArchiveIndexRuntime
         End SyncLock
     End Sub
 
-    Public Shared Sub ResumeRequested(ByVal store As SilaArchiveCenterStore)
+    Public Shared Sub ResumeRequested(ByVal store As VelratoArchiveCenterStore)
         Try
             Using connection = store.OpenConnection()
                 Using command As New SqlClient.SqlCommand(
@@ -82,7 +82,7 @@ Public NotInheritable Class SilaArchiveIndexRuntime
     ''' SqlException escapes so RunWithRecoveryAsync can retry, cancellation ends quietly, and
     ''' anything else stops the loop.
     ''' </summary>
-    Private Shared Async Function RunAsync(ByVal store As SilaArchiveCenterStore, ByVal cancel As CancellationToken, Optional ByVal requireIdle As Boolean = True) As Task
+    Private Shared Async Function RunAsync(ByVal store As VelratoArchiveCenterStore, ByVal cancel As CancellationToken, Optional ByVal requireIdle As Boolean = True) As Task
         Try
             Using connection = store.OpenConnection()
                 If Not SilaArchiveCenterSchema.FullTextAvailable(connection) Then Return
@@ -158,10 +158,10 @@ Public NotInheritable Class SilaArchiveIndexRuntime
     ''' Processes one part (NextPart) of a claimed job on its own connection, then moves the job to
     ''' its next state.
     ''' </summary>
-    Private Shared Async Function ProcessJobAsync(ByVal store As SilaArchiveCenterStore, ByVal lease As SqlClient.SqlConnection, ByVal job As DataRow, ByVal owner As Guid, ByVal cancel As CancellationToken, ByVal requireIdle As Boolean) As Task
+    Private Shared Async Function ProcessJobAsync(ByVal store As VelratoArchiveCenterStore, ByVal lease As SqlClient.SqlConnection, ByVal job As DataRow, ByVal owner As Guid, ByVal cancel As CancellationToken, ByVal requireIdle As Boolean) As Task
         Dim jobID As Guid = CType(job("JobID"), Guid)
         Try
-            Dim reference As New SilaArchiveFileRef() With {.Storage = CType(job("StorageKind"), SilaArchiveStorageKind), .FileID = CLng(job("FileID")), .RevisionID = CType(job("RevisionID"), Guid)}
+            Dim reference As New VelratoArchiveFileRef() With {.Storage = CType(job("StorageKind"), SilaArchiveStorageKind), .FileID = CLng(job("FileID")), .RevisionID = CType(job("RevisionID"), Guid)}
             reference = store.ReadFile(reference, SilaArchiveFolderRights.Edit)
             Using staging As New SilaArchiveStaging()
                 Dim path As String = store.Materialize(reference, staging, False)
@@ -239,7 +239,7 @@ Public NotInheritable Class SilaArchiveIndexRuntime
         Public Property [Partial] As Boolean
         Public Property [Error] As String = ""
         Public Property EngineVersion As String = ""
-        Public Property Parts As New List(Of SilaArchiveTextPart)
+        Public Property Parts As New List(Of VelratoArchiveTextPart)
     End Class
 
     ''' <summary>
@@ -317,7 +317,7 @@ Public NotInheritable Class SilaArchiveIndexRuntime
     ''' Restarts RunAsync 10 seconds after a SqlException. A normal return (no jobs left) or
     ''' cancellation ends it.
     ''' </summary>
-    Private Shared Async Function RunWithRecoveryAsync(ByVal store As SilaArchiveCenterStore, ByVal cancel As CancellationToken) As Task
+    Private Shared Async Function RunWithRecoveryAsync(ByVal store As VelratoArchiveCenterStore, ByVal cancel As CancellationToken) As Task
         Do
             Try
                 Await RunAsync(store, cancel, True).ConfigureAwait(False)

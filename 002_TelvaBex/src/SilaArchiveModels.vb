@@ -296,7 +296,7 @@ Public NotInheritable Class SilaArchiveStore
     End Function
 
     ''' <summary>يجمع INSERT الملف ومستند الصوت في عملية واحدة؛ فلا ينتج عن التسجيل إلا ملف مرتبط المصدر.</summary>
-    Friend Function InsertRecording(entry As SilaArchiveEntry, recording As SilaAudioDraft) As Long
+    Friend Function InsertRecording(entry As SilaArchiveEntry, recording As VelratoAudioDraft) As Long
         If recording IsNot Nothing AndAlso accessGuard Is Nothing Then Throw New UnauthorizedAccessException("التسجيل يتطلب حارس صلاحيات السجل الحالي.")
         Using c = OpenConnection(), tx = c.BeginTransaction()
             ' النسخة المؤقتة تُفتح للقراءة فقط طوال مدة الحفظ، فلا تتغير البايتات التي تُسجل في قاعدة البيانات.

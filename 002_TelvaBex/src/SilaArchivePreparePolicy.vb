@@ -336,7 +336,7 @@ Public NotInheritable Class SilaArchivePhoneUpload
         Try
             Dim store = SilaArchiveCenterRuntime.CreateStore()
             store.EnsureSchema()
-            store.RequestIndex({New SilaArchiveFileRef With {.Storage = SilaArchiveStorageKind.Document, .FileID = entry.IDNumber}}, 10)
+            store.RequestIndex({New VelratoArchiveFileRef With {.Storage = SilaArchiveStorageKind.Document, .FileID = entry.IDNumber}}, 10)
             SilaArchiveIndexRuntime.Start(store)
         Catch ex As Exception
         End Try

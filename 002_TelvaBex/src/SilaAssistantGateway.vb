@@ -229,7 +229,7 @@ Public NotInheritable Class SilaAssistantGateway
     ''' عربي ثابت بلا تشخيص (WEB_ASSISTANT_QUOTA_MONTH = «بلغت الحد الشهري: أكمل
     ''' هذا الشهر أو بدّل الباقة») كي لا يبدو كعطب يحسبه المُستخدم على سيلا.
     ''' </summary>
-    Friend Shared Function QuotaRefusalCode(decision As SilaAiQuotaDecision) As String
+    Friend Shared Function QuotaRefusalCode(decision As VelratoAiQuotaDecision) As String
         ' No decision, or one that can execute, means no refusal and returns "".
         If decision Is Nothing OrElse decision.CanExecute Then Return ""
         Return If(String.Equals(decision.FailureReason, "monthly_limit_reached", StringComparison.Ordinal),

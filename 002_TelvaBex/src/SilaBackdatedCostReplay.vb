@@ -706,10 +706,10 @@ Public NotInheritable Class SilaBackdatedCostReplay
     Public Shared Function Run(ByVal connectionString As String,
                                ByVal invoice As Long,
                                ByVal sheet As Long,
-                               ByVal userID As Long) As SilaBackdatedCostReplayResult
+                               ByVal userID As Long) As VelratoBackdatedCostReplayResult
         ' Invalid input returns success without touching the database.
         If String.IsNullOrWhiteSpace(connectionString) OrElse invoice <= 0 OrElse sheet <= 0 Then
-            Return New SilaBackdatedCostReplayResult() With {
+            Return New VelratoBackdatedCostReplayResult() With {
                 .Success = True,
                 .SkippedDocumentMissing = True,
                 .ResultText = "بيانات مستند غير صحيحة؛ لم يُعد شيء."
@@ -721,9 +721,9 @@ Public NotInheritable Class SilaBackdatedCostReplay
     Public Shared Function Preview(ByVal connectionString As String,
                                    ByVal invoice As Long,
                                    ByVal sheet As Long,
-                                   ByVal userID As Long) As SilaBackdatedCostReplayResult
+                                   ByVal userID As Long) As VelratoBackdatedCostReplayResult
         If String.IsNullOrWhiteSpace(connectionString) OrElse invoice <= 0 OrElse sheet <= 0 Then
-            Return New SilaBackdatedCostReplayResult() With {
+            Return New VelratoBackdatedCostReplayResult() With {
                 .Success = True,
                 .PreviewOnly = True,
                 .SkippedDocumentMissing = True,
@@ -737,7 +737,7 @@ Public NotInheritable Class SilaBackdatedCostReplay
                                          ByVal invoice As Long,
                                          ByVal sheet As Long,
                                          ByVal userID As Long,
-                                         ByVal previewOnly As Boolean) As SilaBackdatedCostReplayResult
+                                         ByVal previewOnly As Boolean) As VelratoBackdatedCostReplayResult
         For attempt = 1 To MaxAttempts
             Dim result = RunOnce(connectionString, invoice, sheet, userID, previewOnly)
             ' Only a failure with deadlock number 1205 is retried. Any other result, including
@@ -745,15 +745,15 @@ Public NotInheritable Class SilaBackdatedCostReplay
             If result.Success OrElse result.SqlErrorNumber <> 1205 OrElse attempt = MaxAttempts Then Return result
             Threading.Thread.Sleep(100 * attempt + (Environment.TickCount And 63))
         Next
-        Return New SilaBackdatedCostReplayResult() With {.ResultText = "لم تكتمل إعادة التكلفة بعد المحاولات."}
+        Return New VelratoBackdatedCostReplayResult() With {.ResultText = "لم تكتمل إعادة التكلفة بعد المحاولات."}
     End Function
 
     Private Shared Function RunOnce(ByVal connectionString As String,
                                     ByVal invoice As Long,
                                     ByVal sheet As Long,
                                     ByVal userID As Long,
-                                    Optional ByVal previewOnly As Boolean = False) As SilaBackdatedCostReplayResult
-        Dim result As New SilaBackdatedCostReplayResult() With {.PreviewOnly = previewOnly}
+                                    Optional ByVal previewOnly As Boolean = False) As VelratoBackdatedCostReplayResult
+        Dim result As New VelratoBackdatedCostReplayResult() With {.PreviewOnly = previewOnly}
         Dim noticeReason As String = Nothing
         Try
             ' The isolated scope keeps the user context set by EnterUserContext from leaking into
@@ -880,7 +880,7 @@ Public NotInheritable Class SilaBackdatedCostReplay
                 End Using
             End Using
         Catch ex As Exception
-            result = New SilaBackdatedCostReplayResult() With {
+            result = New VelratoBackdatedCostReplayResult() With {
                 .SqlErrorNumber = SqlErrorNumber(ex),
                 .ResultText = ex.Message,
                 .PreviewOnly = previewOnly
@@ -980,7 +980,7 @@ Public NotInheritable Class SilaBackdatedCostReplay
         Next
     End Sub
 
-    Private Shared Function BuildReasonText(ByVal preview As SilaInventoryValuationPreview) As String
+    Private Shared Function BuildReasonText(ByVal preview As VelratoInventoryValuationPreview) As String
         Dim reasons As New List(Of String)(preview.Blockers)
         If preview.NeedsSourceReview Then reasons.Add("بيانات مصدر المستند تحتاج مراجعة قبل إعادة التكلفة.")
         If reasons.Count = 0 Then reasons.Add("تعذرت إعادة التكلفة.")

@@ -41,7 +41,7 @@ ORDER BY i.ItemName",
         ' empty.
         If dt.Rows.Count = 1 Then
             Dim row As DataRow = dt.Rows(0)
-            result.ResolvedEntity = New SilaEntityRef("item") With {
+            result.ResolvedEntity = New VelratoEntityRef("item") With {
                 .Id = Convert.ToInt32(row("ItemID")),
                 .Name = Convert.ToString(row("ItemName")).Trim(),
                 .Text = Convert.ToString(row("ItemName")).Trim(),
@@ -55,7 +55,7 @@ ORDER BY i.ItemName",
         ' Several matches are offered as suggestions, ordered by item name, with no item resolved.
         ' They share one score, so the order comes only from the query.
         For Each row As DataRow In dt.Rows
-            result.Suggestions.Add(New SilaSuggestionOption With {
+            result.Suggestions.Add(New VelratoSuggestionOption With {
                 .EntityType = "item",
                 .EntityId = Convert.ToInt32(row("ItemID")),
                 .Label = Convert.ToString(row("ItemName")).Trim(),

@@ -8,7 +8,7 @@ Public NotInheritable Class SilaBookOnLoanException
     Public Sub New(sheetIdValue As Long, branchNameValue As String)
         ' The message is built from the name as passed. BranchName is stored trimmed, and a
         ' null name becomes "".
-        MyBase.New(SilaDocumentNumbering.LoanSentence(branchNameValue))
+        MyBase.New(VelratoDocumentNumbering.LoanSentence(branchNameValue))
         SheetID = sheetIdValue
         BranchName = If(branchNameValue, "").Trim()
     End Sub

@@ -58,7 +58,7 @@ Public NotInheritable Class SilaBranchBookLoan
                     ' The name is capped at 100 characters and trimmed again, since the cut
                     ' may end on a space.
                     If name.Length > 100 Then name = name.Substring(0, 100).Trim()
-                    SilaDocumentNumbering.LendBooks(cn, tx, ids, name)
+                    VelratoDocumentNumbering.LendBooks(cn, tx, ids, name)
                 End If
                 tx.Commit()
             End Using

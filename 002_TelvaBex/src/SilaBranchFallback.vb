@@ -149,8 +149,8 @@ Public NotInheritable Class SilaBranchFallback
             ByVal eligible As Func(Of Boolean), ByVal userAvailable As Func(Of Boolean),
             ByVal ask As Func(Of Boolean),
             ByVal switchToLocal As Action, ByVal markLost As Action(Of Boolean)) _
-            As SilaOfflineLossCoordinator
-        Return New SilaOfflineLossCoordinator(New SilaOfflineLossEnvironment With {
+            As VelratoOfflineLossCoordinator
+        Return New VelratoOfflineLossCoordinator(New SilaOfflineLossEnvironment With {
             .Eligible = eligible,
             .HasOfflineData = Function() True,
             .AutomaticMode = Function() False,

@@ -159,7 +159,7 @@ Public NotInheritable Class SilaBranchMailboxPump
 
     ' One run without the background loop, for the tests and the manual
     ' button, the snapshot is made in the same call.
-    Public Shared Function RunOnce(companyConnectionString As String, token As CancellationToken) As SilaBranchMailboxPumpResult
+    Public Shared Function RunOnce(companyConnectionString As String, token As CancellationToken) As VelratoBranchMailboxPumpResult
         Return RunPass(companyConnectionString, token, False)
     End Function
 
@@ -190,8 +190,8 @@ Public NotInheritable Class SilaBranchMailboxPump
         End Try
     End Function
 
-    Private Shared Function RunPass(companyConnectionString As String, token As CancellationToken, snapshotInBackground As Boolean) As SilaBranchMailboxPumpResult
-        Dim result = New SilaBranchMailboxPumpResult()
+    Private Shared Function RunPass(companyConnectionString As String, token As CancellationToken, snapshotInBackground As Boolean) As VelratoBranchMailboxPumpResult
+        Dim result = New VelratoBranchMailboxPumpResult()
         Try
             If String.IsNullOrWhiteSpace(companyConnectionString) Then Return result
             ' Drain mode, the mailbox is switched off but still holds work, keep
@@ -271,7 +271,7 @@ Public NotInheritable Class SilaBranchMailboxPump
         End Try
     End Function
 
-    Private Shared Function Stops(reply As SilaMailboxResult, result As SilaBranchMailboxPumpResult, what As String) As Boolean
+    Private Shared Function Stops(reply As VelratoMailboxResult, result As VelratoBranchMailboxPumpResult, what As String) As Boolean
         ' True tells the caller to end the pass. Detail is overwritten with the step name,
         ' status and code. Status becomes unreachable, no_session or failed. A Nothing reply
         ' counts as success.
@@ -310,7 +310,7 @@ Public NotInheritable Class SilaBranchMailboxPump
         End Try
     End Function
 
-    Private Shared Sub PassCore(cs As String, key As String, token As CancellationToken, snapshotInBackground As Boolean, result As SilaBranchMailboxPumpResult, drain As Boolean)
+    Private Shared Sub PassCore(cs As String, key As String, token As CancellationToken, snapshotInBackground As Boolean, result As VelratoBranchMailboxPumpResult, drain As Boolean)
         ' The companyId is a stable key of the database, the mailboxId is
         ' derived from it.
         Dim companyId As String = String.Empty, company As String = String.Empty
@@ -318,7 +318,7 @@ Public NotInheritable Class SilaBranchMailboxPump
             result.Detail = "no company key"
             Return
         End If
-        Dim devices As List(Of SilaBranchMailboxDeviceRow)
+        Dim devices As List(Of VelratoBranchMailboxDeviceRow)
         Try
             devices = SilaBranchMailboxSnapshotMaker.ReadDevices(cs)
         Catch ex As SqlException
@@ -374,7 +374,7 @@ Public NotInheritable Class SilaBranchMailboxPump
                 token.ThrowIfCancellationRequested()
                 ' A device with an empty name is labelled by its code, e.g. code 7 becomes "PC
                 ' 7".
-                Dim device = New SilaMailboxDevice() With {
+                Dim device = New VelratoMailboxDevice() With {
                         .DeviceKey = row.DeviceKey,
                         .PublicKey = row.SignKey,
                         .BranchId = row.BranchId,
@@ -461,7 +461,7 @@ Public NotInheritable Class SilaBranchMailboxPump
         End SyncLock
     End Sub
 
-    Private Shared Function DevicesHashOf(devices As List(Of SilaBranchMailboxDeviceRow)) As String
+    Private Shared Function DevicesHashOf(devices As List(Of VelratoBranchMailboxDeviceRow)) As String
         ' Sorted by key with an ordinal compare, so the hash does not depend on the order the
         ' rows arrive in. A change of code, branch, name or signing key changes the hash and
         ' triggers registration.
@@ -472,7 +472,7 @@ Public NotInheritable Class SilaBranchMailboxPump
 
     ' Work items from the devices, each file is downloaded, imported and then
     ' acknowledged. True means the caller can proceed, False means the pass is over.
-    Private Shared Function TakeWork(cs As String, client As SilaMailboxClient, token As CancellationToken, result As SilaBranchMailboxPumpResult) As Boolean
+    Private Shared Function TakeWork(cs As String, client As SilaMailboxClient, token As CancellationToken, result As VelratoBranchMailboxPumpResult) As Boolean
         Dim folder = Path.Combine(HomeFolder(), "work")
         Directory.CreateDirectory(folder)
         SweepOld(folder)
@@ -614,7 +614,7 @@ Public NotInheritable Class SilaBranchMailboxPump
     ' For each device an answers file is built and sent when its requests
     ' changed, a file with the same content as the last one sent is not
     ' uploaded again.
-    Private Shared Function SendAnswers(cs As String, key As String, devices As List(Of SilaBranchMailboxDeviceRow), client As SilaMailboxClient, token As CancellationToken, result As SilaBranchMailboxPumpResult, settledNow As Dictionary(Of String, Long)) As Boolean
+    Private Shared Function SendAnswers(cs As String, key As String, devices As List(Of VelratoBranchMailboxDeviceRow), client As SilaMailboxClient, token As CancellationToken, result As VelratoBranchMailboxPumpResult, settledNow As Dictionary(Of String, Long)) As Boolean
         Dim state = ReadState(key)
         Dim fingerprints As Dictionary(Of String, String)
         Try
@@ -718,7 +718,7 @@ Public NotInheritable Class SilaBranchMailboxPump
 
     ' Devices that asked the server for a fresh snapshot, with the time of
     ' their request, so a newly set up device gets one soon.
-    Private Shared Function ReadWanted(cs As String, key As String, devices As List(Of SilaBranchMailboxDeviceRow), client As SilaMailboxClient, token As CancellationToken) As Dictionary(Of String, Date)
+    Private Shared Function ReadWanted(cs As String, key As String, devices As List(Of VelratoBranchMailboxDeviceRow), client As SilaMailboxClient, token As CancellationToken) As Dictionary(Of String, Date)
         Dim wanted = New Dictionary(Of String, Date)(StringComparer.OrdinalIgnoreCase)
         Dim state = ReadState(key)
         ' A pending upload is finished first.
@@ -818,7 +818,7 @@ Public NotInheritable Class SilaBranchMailboxPump
         Dim wantedCopy = New Dictionary(Of String, Date)(wanted, StringComparer.OrdinalIgnoreCase)
         Task.Run(Sub()
                      Try
-                         Dim observed = New SilaBranchMailboxPumpResult()
+                         Dim observed = New VelratoBranchMailboxPumpResult()
                          SnapshotPhase(cs, key, client, coverage, wantedCopy, token, observed)
                          If observed.SnapshotMade OrElse observed.Status = "failed" Then Trace.WriteLine("SILA_MAILBOX_SNAPSHOT status=" & observed.Status & " made=" & observed.SnapshotMade.ToString() & " " & observed.Detail)
                      Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
@@ -834,7 +834,7 @@ Public NotInheritable Class SilaBranchMailboxPump
     ' Makes a snapshot, encrypts it, uploads it with its manifest and clears
     ' the pending entry. An upload that failed is retried with the same
     ' snapshot until it is older than 24 hours.
-    Private Shared Sub SnapshotPhase(cs As String, key As String, client As SilaMailboxClient, settledNow As Dictionary(Of String, Long), wanted As Dictionary(Of String, Date), token As CancellationToken, result As SilaBranchMailboxPumpResult)
+    Private Shared Sub SnapshotPhase(cs As String, key As String, client As SilaMailboxClient, settledNow As Dictionary(Of String, Long), wanted As Dictionary(Of String, Date), token As CancellationToken, result As VelratoBranchMailboxPumpResult)
         Try
             ' Another process is already working on the snapshot.
             Using snapshotLock = TryHold(Path.Combine(HomeFolder(), key & ".snapshot.lock"))
@@ -990,7 +990,7 @@ Public NotInheritable Class SilaBranchMailboxPump
     End Sub
 
     ' One cycle of the pump for the connection of the service.
-    Public Shared Function Tick(companyConnectionString As String, token As CancellationToken) As SilaBranchMailboxPumpResult
+    Public Shared Function Tick(companyConnectionString As String, token As CancellationToken) As VelratoBranchMailboxPumpResult
         Try
             If String.IsNullOrWhiteSpace(companyConnectionString) Then Return Nothing
             ' A branch database or a local copy never pumps the mailbox.

@@ -93,7 +93,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
     ''' <param name="token">The cancellation sign.</param>
     Public Shared Function Run(profile As SilaBranchLocalProfile,
         localConnectionString As String, refreshCopy As Boolean,
-        progress As IProgress(Of String), token As CancellationToken) As SilaBranchMailboxResult
+        progress As IProgress(Of String), token As CancellationToken) As VelratoBranchMailboxResult
         Return Run(profile, localConnectionString, refreshCopy, progress, token, Nothing)
     End Function
     ''' <summary>Carries one exchange from start to finish within the caller's sync session,
@@ -101,8 +101,8 @@ Public NotInheritable Class SilaBranchMailboxTransport
     Public Shared Function Run(profile As SilaBranchLocalProfile,
         localConnectionString As String, refreshCopy As Boolean,
         progress As IProgress(Of String), token As CancellationToken,
-        session As SilaBranchSyncSession) As SilaBranchMailboxResult
-        Dim result As New SilaBranchMailboxResult
+        session As VelratoBranchSyncSession) As VelratoBranchMailboxResult
+        Dim result As New VelratoBranchMailboxResult
         Try
             If Not SilaBranchMailboxSettings.Enabled(localConnectionString) Then Return result
             Return RunPass(profile, localConnectionString, refreshCopy, progress, token, session)
@@ -170,7 +170,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
                 Dim client As SilaMailboxClient =
                     SilaMailboxClient.ForDevice(url, SilaMailboxIdentity.MailboxIdFor(device.CompanyPublicKey),
                         deviceKey, store.DeviceSigningPrivateKey)
-                Dim probe As New SilaBranchMailboxResult
+                Dim probe As New VelratoBranchMailboxResult
                 ' No cancellation token is used here. A cancelled transport reply still
                 ' throws, and the catch below turns it into -1.
                 If ApplyAnswers(store, client, CancellationToken.None, probe) <> "ok" Then Return -1
@@ -198,7 +198,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
     End Function
     ''' <summary>Turns the service's result into a status text. A cancelled transport call
     ''' throws <see cref="OperationCanceledException"/>.</summary>
-    Private Shared Function Mapped(res As SilaMailboxResult, token As CancellationToken) As String
+    Private Shared Function Mapped(res As VelratoMailboxResult, token As CancellationToken) As String
         If res Is Nothing Then Return "failed:none"
         If res.IsOk Then Return "ok"
         ' A transport failure becomes an OperationCanceledException when the token is
@@ -235,7 +235,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
             End Using
         End Using
     End Function
-    Private Shared Sub MirrorQuietly(localCs As String, store As SilaOfflineStore)
+    Private Shared Sub MirrorQuietly(localCs As String, store As VelratoOfflineStore)
         Try
             SilaBranchOutbox.MirrorStates(localCs, store)
         Catch ex As Exception When TypeOf ex IsNot OutOfMemoryException
@@ -393,7 +393,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
     End Function
     ''' <summary>Counts the deposited states that lie inside the mailed ranges. Reads the local
     ''' store only.</summary>
-    Private Shared Function CountDeposited(store As SilaOfflineStore,
+    Private Shared Function CountDeposited(store As VelratoOfflineStore,
             mailRecord As Record) As Long
         ' Counts local store states only; CountInCloud counts the outbox table instead.
         If mailRecord.Mailed.Count = 0 Then Return 0L
@@ -407,10 +407,10 @@ Public NotInheritable Class SilaBranchMailboxTransport
     End Function
     Private Shared Function RunPass(profile As SilaBranchLocalProfile, localCs As String,
             refreshCopy As Boolean, progress As IProgress(Of String), token As CancellationToken,
-            session As SilaBranchSyncSession) As SilaBranchMailboxResult
-        Dim result As New SilaBranchMailboxResult
+            session As VelratoBranchSyncSession) As VelratoBranchMailboxResult
+        Dim result As New VelratoBranchMailboxResult
         Dim openReason As String = String.Empty
-        Using store As SilaOfflineStore =
+        Using store As VelratoOfflineStore =
                 SilaBranchOutboxUpload.OpenOutboxStoreForSend(localCs, session IsNot Nothing, openReason)
             ' Nothing is opened when the store cannot be taken, so the cashier is told to
             ' retry shortly.
@@ -538,9 +538,9 @@ Public NotInheritable Class SilaBranchMailboxTransport
     ''' <summary>Exports the pending work from the lowest pending sequence number, uploads the
     ''' file and marks the uploaded states deposited. A file already exported for the same range
     ''' is reused.</summary>
-    Private Shared Function UploadPending(store As SilaOfflineStore, client As SilaMailboxClient,
+    Private Shared Function UploadPending(store As VelratoOfflineStore, client As SilaMailboxClient,
             deviceKey As Guid, mailRecord As Record, token As CancellationToken,
-            result As SilaBranchMailboxResult) As String
+            result As VelratoBranchMailboxResult) As String
         Dim states As List(Of SilaOfflineStateInfo) = store.ListStates()
         Dim pending As New List(Of SilaOfflineStateInfo)
         For Each info In states
@@ -632,8 +632,8 @@ Public NotInheritable Class SilaBranchMailboxTransport
         Return "ok"
     End Function
     ''' <summary>Fetches the answers newer than the last applied serial and applies them.</summary>
-    Private Shared Function ApplyAnswers(store As SilaOfflineStore, client As SilaMailboxClient,
-            token As CancellationToken, result As SilaBranchMailboxResult) As String
+    Private Shared Function ApplyAnswers(store As VelratoOfflineStore, client As SilaMailboxClient,
+            token As CancellationToken, result As VelratoBranchMailboxResult) As String
         Dim lastApplied As SilaOfflineAnswersApplyResult = SilaOfflineAnswersFile.LastApplied(store)
         ' Without a successfully read last applied serial, since is 0 and every answer is
         ' fetched.
@@ -654,24 +654,24 @@ Public NotInheritable Class SilaBranchMailboxTransport
     End Function
     ''' <summary>Puts mailed work back into the queue when head office reports the work item
     ''' imported but does not hold the documents.</summary>
-    Private Shared Function RequeueLost(store As SilaOfflineStore, client As SilaMailboxClient,
+    Private Shared Function RequeueLost(store As VelratoOfflineStore, client As SilaMailboxClient,
             mailRecord As Record, localCs As String, token As CancellationToken,
-            result As SilaBranchMailboxResult) As Integer
+            result As VelratoBranchMailboxResult) As Integer
         Dim lastApplied As SilaOfflineAnswersApplyResult = SilaOfflineAnswersFile.LastApplied(store)
         If Not String.Equals(lastApplied.Status, "ok", StringComparison.Ordinal) OrElse
                 lastApplied.Held.Count = 0 Then Return 0
         If mailRecord.Mailed.Count = 0 Then Return 0
-        Dim server As SilaBranchServerRow = SilaBranchServerStore.TryRead(localCs)
+        Dim server As VelratoBranchServerRow = SilaBranchServerStore.TryRead(localCs)
         If server Is Nothing OrElse Not server.IsActive Then Return 0
         Dim windowStart As DateTime? = SilaBranchOutbox.ReconcileWindowStart(localCs, server)
         If Not windowStart.HasValue Then Return 0
-        Dim rows As List(Of SilaBranchReconcileRow) = SilaBranchOutbox.ReconcileRows(localCs, windowStart.Value)
+        Dim rows As List(Of VelratoBranchReconcileRow) = SilaBranchOutbox.ReconcileRows(localCs, windowStart.Value)
         If rows.Count = 0 Then Return 0
         Dim states As New Dictionary(Of Long, SilaOfflineStateInfo)
         For Each info In store.ListStates()
             states(info.Seq) = info
         Next
-        Dim byItem As New Dictionary(Of Guid, List(Of SilaBranchReconcileRow))
+        Dim byItem As New Dictionary(Of Guid, List(Of VelratoBranchReconcileRow))
         For Each row In rows
             Dim info As SilaOfflineStateInfo = Nothing
             ' Only a deposited, unvoided state whose request id matches the reconcile row is a
@@ -691,7 +691,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
                     ' that upload is left alone.
                     If item IsNot Nothing AndAlso SharedAbove(lastApplied.Held, item.NewRanges, row.Seq) Then
                         If Not byItem.ContainsKey(item.Id) Then
-                            byItem(item.Id) = New List(Of SilaBranchReconcileRow)
+                            byItem(item.Id) = New List(Of VelratoBranchReconcileRow)
                         End If
                         byItem(item.Id).Add(row)
                     End If
@@ -744,7 +744,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
     ''' <summary>Asks head office to prepare fresh data. Per store the request goes out at most
     ''' once every AskEveryMinutes minutes, unless the served snapshot is no older than the
     ''' last ask.</summary>
-    Private Shared Sub AskForFreshData(store As SilaOfflineStore, client As SilaMailboxClient,
+    Private Shared Sub AskForFreshData(store As VelratoOfflineStore, client As SilaMailboxClient,
             token As CancellationToken, outcome As RefreshOutcome,
             Optional servedSnapshotUtc As DateTime? = Nothing)
         ' WaitCode is PendingDocuments even when no request is sent.
@@ -805,11 +805,11 @@ Public NotInheritable Class SilaBranchMailboxTransport
     ''' <param name="token">The cancellation sign.</param>
     ''' <param name="result">The exchange's result so far.</param>
     Private Shared Function RefreshFromSnapshot(profile As SilaBranchLocalProfile,
-        localCs As String, store As SilaOfflineStore, client As SilaMailboxClient,
+        localCs As String, store As VelratoOfflineStore, client As SilaMailboxClient,
         deviceKey As Guid, device As SilaOfflineDeviceInfo,
-        session As SilaBranchSyncSession,
+        session As VelratoBranchSyncSession,
         progress As IProgress(Of String), token As CancellationToken,
-        result As SilaBranchMailboxResult) As RefreshOutcome
+        result As VelratoBranchMailboxResult) As RefreshOutcome
         Dim outcome As New RefreshOutcome
         Dim silent As String =
             "وصل جواب الشركة عن عملك، ولم يكتمل تحديث بيانات الشركة، وبقيت بيانات الفرع كما كانت. أعد المزامنة لاحقًا."
@@ -855,7 +855,7 @@ Public NotInheritable Class SilaBranchMailboxTransport
             End If
             Return outcome
         End If
-        Dim snapshotInfo As SilaMailboxSnapshotInfo = snapshot.Value
+        Dim snapshotInfo As VelratoMailboxSnapshotInfo = snapshot.Value
         If snapshotInfo Is Nothing Then
             outcome.Line = NoNewerDataLine
             AskForFreshData(store, client, token, outcome)
@@ -1003,13 +1003,13 @@ Public NotInheritable Class SilaBranchMailboxTransport
             ' The cipher is deleted before the restore so it and the backup are not both kept
             ' on disk during it.
             DeleteQuietly(snapshotFile)
-            Dim profileNow As SilaBranchSeedState
+            Dim profileNow As VelratoBranchSeedState
             Using localCn As New SqlClient.SqlConnection(localDb)
                 localCn.Open()
                 profileNow = SilaBranchServerStore.TryReadState(localCn, Nothing)
             End Using
             Dim files As New List(Of String) From {backupFile}
-            Dim used = SilaBranchRemoteCopy.RefreshFromLocalFiles(New SilaBranchRemoteCopyResult(), profile,
+            Dim used = SilaBranchRemoteCopy.RefreshFromLocalFiles(New VelratoBranchRemoteCopyResult(), profile,
                 localDb, files, True, profileNow, True, Nothing, progress)
             If String.Equals(used.Status, "done", StringComparison.Ordinal) Then
                 SilaBranchMailboxSettings.Forget()

@@ -191,8 +191,8 @@ Public NotInheritable Class SilaBranchNumbering
                                             branchId As Long,
                                             sheetId As Long,
                                             documentDate As Date?) As String
-        Dim settings As SilaDocumentNumbering.BookNumbering =
-            SilaDocumentNumbering.ReadSettings(connection, transaction, sheetId)
+        Dim settings As VelratoDocumentNumbering.BookNumbering =
+            VelratoDocumentNumbering.ReadSettings(connection, transaction, sheetId)
         Dim year As Integer = If(documentDate.HasValue, documentDate.Value.Year, Date.Today.Year)
         ' Yearly books keep one counter per year. Other books use year 0, so their counter
         ' continues across years.
@@ -260,7 +260,7 @@ Public NotInheritable Class SilaBranchNumbering
             ' Sheets without yearly numbering, and scope counters, are keyed under year 0,
             ' matching how they are reserved.
             Dim nextYear As Integer = 0
-            If sheetId > 0 AndAlso SilaDocumentNumbering.ReadSettings(connection, transaction, sheetId).Yearly Then
+            If sheetId > 0 AndAlso VelratoDocumentNumbering.ReadSettings(connection, transaction, sheetId).Yearly Then
                 nextYear = year
             End If
             Raise(connection, transaction, branchId, sheetId, scope, nextYear, counter + 1)

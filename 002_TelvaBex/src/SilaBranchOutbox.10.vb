@@ -57,7 +57,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 Gone(row, head) : Return
             End If
             Dim kindName As String = Nothing
-            If Not SilaBranchOutboxReader.KindNames.TryGetValue(head.Kind, kindName) Then
+            If Not VelratoBranchOutboxReader.KindNames.TryGetValue(head.Kind, kindName) Then
                 Stay(row, ReasonKind) : Return
             End If
             ' These conditions throw instead of calling Stay, so the row keeps its state and is
@@ -70,7 +70,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             If row.Family = "Q" AndAlso _treeMark >= 0 AndAlso head.MaxAccount > _treeMark Then
                 Stay(row, ReasonNewCard) : Return
             End If
-            Dim doc As New SilaBranchOutboxDocument With {
+            Dim doc As New VelratoBranchOutboxDocument With {
                 .Family = row.Family, .Kind = head.Kind, .Sheet = head.Sheet, .Id = head.Id,
                 .DocDate = head.DocDate, .Saved = head.Saved}
             ' Q rows are dated by their save time, and other rows by their document date. Both use
@@ -420,7 +420,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 "CONVERT(nvarchar(1), ISNULL(UnitDefult, 0)) D " &
                 "FROM dbo.TblUnity WHERE ItemID = @i ORDER BY UnitID",
                 "@i", itemId).Rows
-                sb.Append(SilaBranchOutboxReader.Lng(u("UnitID")).ToString(Inv)).Append("|"c)
+                sb.Append(VelratoBranchOutboxReader.Lng(u("UnitID")).ToString(Inv)).Append("|"c)
                 sb.Append(Convert.ToString(u("UnitName"), Inv)).Append("|"c)
                 sb.Append(Convert.ToString(u("Factor"), Inv)).Append("|"c)
                 sb.Append(Convert.ToString(u("Price"), Inv)).Append("|"c)

@@ -105,15 +105,15 @@ Partial Public NotInheritable Class SilaBranchOutbox
             If t.Rows.Count > 0 Then
                 Dim d As DataRow = t.Rows(0)
                 h.Exists = True
-                h.Id = SilaBranchOutboxReader.Lng(d.Item("Id"))
-                h.Sheet = SilaBranchOutboxReader.Lng(d.Item("Sheet"))
+                h.Id = VelratoBranchOutboxReader.Lng(d.Item("Id"))
+                h.Sheet = VelratoBranchOutboxReader.Lng(d.Item("Sheet"))
                 h.Kind = 25
-                h.Deleted = SilaBranchOutboxReader.Lng(d.Item("Del")) <> 0
-                h.Waiting = SilaBranchOutboxReader.Lng(d.Item("Wait")) <> 0
-                h.QaidId = SilaBranchOutboxReader.Lng(d.Item("QaidID"))
-                h.Legs = CInt(SilaBranchOutboxReader.Lng(d.Item("Legs")))
-                h.UserNo = SilaBranchOutboxReader.Lng(d.Item("UserNo"))
-                h.MaxAccount = SilaBranchOutboxReader.Lng(d.Item("MaxAccount"))
+                h.Deleted = VelratoBranchOutboxReader.Lng(d.Item("Del")) <> 0
+                h.Waiting = VelratoBranchOutboxReader.Lng(d.Item("Wait")) <> 0
+                h.QaidId = VelratoBranchOutboxReader.Lng(d.Item("QaidID"))
+                h.Legs = CInt(VelratoBranchOutboxReader.Lng(d.Item("Legs")))
+                h.UserNo = VelratoBranchOutboxReader.Lng(d.Item("UserNo"))
+                h.MaxAccount = VelratoBranchOutboxReader.Lng(d.Item("MaxAccount"))
                 h.MaxItem = 0  ' voucher carries no items
                 ' The save date falls back from SaveDate to DocumentDate to today. The time falls
                 ' back to 12:00 when SaveTime is null or not a TimeSpan.
@@ -137,7 +137,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 Stay(row, ReasonNewCard)
                 Return
             End If
-            Dim doc As New SilaBranchOutboxDocument() With {.Family = "T", .Kind = 25, .Sheet = h.Sheet, .Id = h.Id, .DocDate = h.DocDate, .Saved = h.Saved}
+            Dim doc As New VelratoBranchOutboxDocument() With {.Family = "T", .Kind = 25, .Sheet = h.Sheet, .Id = h.Id, .DocDate = h.DocDate, .Saved = h.Saved}
             Dim dayText As String = h.DocDate.ToString("yyyy-MM-dd", Inv)
             Dim doc_no As String = _reader.DocumentNumber(doc)
             Dim build As Func(Of String, String, Date, String) =
@@ -196,12 +196,12 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 Gone(row, h)
                 Return
             End If
-            Dim doc As New SilaBranchOutboxDocument() With {.Family = "J", .Kind = 24, .Sheet = h.Sheet, .Id = h.Id, .DocDate = h.DocDate, .Saved = h.Saved}
+            Dim doc As New VelratoBranchOutboxDocument() With {.Family = "J", .Kind = 24, .Sheet = h.Sheet, .Id = h.Id, .DocDate = h.DocDate, .Saved = h.Saved}
             Dim dayText As String = h.DocDate.ToString("yyyy-MM-dd", Inv)
             Dim doc_no As String = _reader.DocumentNumber(doc)
             Dim build As Func(Of String, String, Date, String) =
                 Function(docAccount As String, _obsoleteItemNumber As String, _ignoredItemDay As Date) As String
-                    Return CType(doc, SilaBranchOutboxEnvelopes).WrapMemoryCount(doc_no, docAccount, dayText, PlugCountDescription, Nothing, SilaBranchOutboxReader.ToDate("2000-01-01"))
+                    Return CType(doc, SilaBranchOutboxEnvelopes).WrapMemoryCount(doc_no, docAccount, dayText, PlugCountDescription, Nothing, VelratoBranchOutboxReader.ToDate("2000-01-01"))
                 End Function
             Dim bodyText As String = build("0-00", "00", FixedStamp)
             If bodyText Is Nothing Then
@@ -224,12 +224,12 @@ Partial Public NotInheritable Class SilaBranchOutbox
             If t.Rows.Count = 0 Then Return h
             Dim d As DataRow = t.Rows(0)
             h.Exists = True
-            h.Id = SilaBranchOutboxReader.Lng(d.Item("Id"))
-            h.Sheet = SilaBranchOutboxReader.Lng(d.Item("Sheet"))
-            h.Kind = CInt(SilaBranchOutboxReader.Lng(d.Item("Kind")))
-            h.Deleted = SilaBranchOutboxReader.Lng(d.Item("Del")) <> 0
-            h.Waiting = SilaBranchOutboxReader.Lng(d.Item("Wait")) <> 0
-            h.UserNo = SilaBranchOutboxReader.Lng(d.Item("UserNo"))
+            h.Id = VelratoBranchOutboxReader.Lng(d.Item("Id"))
+            h.Sheet = VelratoBranchOutboxReader.Lng(d.Item("Sheet"))
+            h.Kind = CInt(VelratoBranchOutboxReader.Lng(d.Item("Kind")))
+            h.Deleted = VelratoBranchOutboxReader.Lng(d.Item("Del")) <> 0
+            h.Waiting = VelratoBranchOutboxReader.Lng(d.Item("Wait")) <> 0
+            h.UserNo = VelratoBranchOutboxReader.Lng(d.Item("UserNo"))
             Dim sd As Date = If(IsDBNull(d.Item("SaveDate")),
                 If(IsDBNull(d.Item("DocDate")), Date.Today, CDate(d.Item("DocDate"))), CDate(d.Item("SaveDate")))
             Dim st As TimeSpan = If(IsDBNull(d.Item("SaveTime")) OrElse Not (TypeOf d.Item("SaveTime") Is TimeSpan),
@@ -320,10 +320,10 @@ Partial Public NotInheritable Class SilaBranchOutbox
             End If
             ' The wage day comes from the save time, not from the document date.
             Dim docDay As String = h.Saved.ToString("yyyy-MM-dd", Inv)
-            Dim doc_no As String = _reader.DocumentNumber(New SilaBranchOutboxDocument() With {.Family = "Q", .Kind = 11, .Sheet = h.Sheet, .Id = h.Id})
+            Dim doc_no As String = _reader.DocumentNumber(New VelratoBranchOutboxDocument() With {.Family = "Q", .Kind = 11, .Sheet = h.Sheet, .Id = h.Id})
             Dim build As Func(Of String, String, Date, String) =
                 Function(docAccount As String, _obsoleteItemNumber As String, _ignoredItemDay As Date) As String
-                    Return CType(New SilaBranchOutboxDocument() With {.Family = "Q", .Kind = 11, .Sheet = h.Sheet, .Id = h.Id, .DocDate = h.Saved.Date, .Saved = h.Saved}, SilaBranchOutboxEnvelopes).WrapMarbleWage(_reader.MarbleDailyWage(h.Id), docAccount, doc_no, docDay, PlugWageDescription)
+                    Return CType(New VelratoBranchOutboxDocument() With {.Family = "Q", .Kind = 11, .Sheet = h.Sheet, .Id = h.Id, .DocDate = h.Saved.Date, .Saved = h.Saved}, SilaBranchOutboxEnvelopes).WrapMarbleWage(_reader.MarbleDailyWage(h.Id), docAccount, doc_no, docDay, PlugWageDescription)
                 End Function
             Dim bodyText As String = build("0-00", "00", FixedStamp)
             If bodyText Is Nothing Then

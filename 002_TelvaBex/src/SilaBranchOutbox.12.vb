@@ -6,14 +6,14 @@ Partial Public NotInheritable Class SilaBranchOutbox
 
     Partial Private NotInheritable Class Builder
 
-        Private Sub FillItemEdit(ByVal model As SilaBranchCardEdit, ByVal itemId As Long, ByVal card As DataRow, ByVal old As Dictionary(Of String, String), ByVal oldBin As Dictionary(Of String, Byte()))
+        Private Sub FillItemEdit(ByVal model As VelratoBranchCardEdit, ByVal itemId As Long, ByVal card As DataRow, ByVal old As Dictionary(Of String, String), ByVal oldBin As Dictionary(Of String, Byte()))
             Dim uText As String = Nothing
             If old.TryGetValue("default_unit", uText) Then
                 Dim cur = Convert.ToString(ScalarOf("SELECT TOP(1) LTRIM(RTRIM(ISNULL(UnitName, N''))) FROM dbo.TblUnity WHERE ItemID = @i AND UnitDefult = 1", "@i", itemId), Inv)
                 ' A default unit that is now blank or missing reports no change. Only a non-empty
                 ' name that differs ordinally is sent.
                 If Not String.Equals(uText, cur, StringComparison.Ordinal) AndAlso cur.Length > 0 Then
-                    model.Changes.Add(New SilaBranchFieldChange("unit_name", uText, cur))
+                    model.Changes.Add(New VelratoBranchFieldChange("unit_name", uText, cur))
                 End If
             End If
             If card.Table.Columns.Contains("ItemImage") AndAlso oldBin.ContainsKey("image") Then
@@ -24,7 +24,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 Dim oldH = If(oldB Is Nothing OrElse oldB.Length = 0, "", SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(oldB)).ToLowerInvariant())
                 If Not String.Equals(oldH, ImageHashText(newB), StringComparison.Ordinal) Then
                     Dim newText = If(newB Is Nothing OrElse newB.Length = 0, "", Convert.ToBase64String(newB))
-                    model.Changes.Add(New SilaBranchFieldChange("image", oldH, newText))
+                    model.Changes.Add(New VelratoBranchFieldChange("image", oldH, newText))
                 End If
             End If
             Dim uTextU As String = Nothing
@@ -45,7 +45,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 Dim tu = Table("SELECT UnitID, RTRIM(CONVERT(nvarchar(max), ISNULL(UnitName, N''))) UnitName, CONVERT(nvarchar(40), CONVERT(decimal(19,3), ISNULL(UnitKmia, 0))) Factor, CONVERT(nvarchar(40), CONVERT(decimal(19,3), ISNULL(UnitSar, 0))) Price FROM dbo.TblUnity WHERE ItemID = @i ORDER BY UnitID", "@i", itemId)
                 Dim cur As New HashSet(Of Long)()
                 For Each row1 As DataRow In tu.Rows
-                    Dim uid = SilaBranchOutboxReader.Lng(row1("UnitID"))
+                    Dim uid = VelratoBranchOutboxReader.Lng(row1("UnitID"))
                     cur.Add(uid)
                     Dim op As String() = Nothing
                     If Not oldU.TryGetValue(uid, op) Then
@@ -67,7 +67,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                             End Select
                             If Not String.Equals(op(i), curVal, StringComparison.Ordinal) Then
                                 If changed Is Nothing Then changed = New SilaBranchUnitChange() With {.Op = "change", .UnitId = uid}
-                                changed.Changes.Add(New SilaBranchFieldChange(uN(i), op(i), If(i = 0, CObj(Convert.ToString(row1("UnitName"), Inv)), If(i = 1, Convert.ToString(row1("Factor"), Inv), Convert.ToString(row1("Price"), Inv)))))
+                                changed.Changes.Add(New VelratoBranchFieldChange(uN(i), op(i), If(i = 0, CObj(Convert.ToString(row1("UnitName"), Inv)), If(i = 1, Convert.ToString(row1("Factor"), Inv), Convert.ToString(row1("Price"), Inv)))))
                             End If
                         Next
                         If changed IsNot Nothing Then model.Units.Add(changed)
@@ -105,7 +105,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     curB.Add(code)
                     If Not oldB.ContainsKey(code) Then
                         Dim chg As New SilaBranchBarcodeChange() With {.Op = "add", .Barcode = code}
-                        Dim unit = SilaBranchOutboxReader.Lng(r("Unit"))
+                        Dim unit = VelratoBranchOutboxReader.Lng(r("Unit"))
                         ' Unit 0 means the barcode has no unit, so neither an id nor a name is
                         ' sent. When the item has no units snapshot, seededU is Nothing and the
                         ' unit goes by name.
@@ -193,9 +193,9 @@ Partial Public NotInheritable Class SilaBranchOutbox
         ''' card. An account whose parent is not on the master yet keeps waiting.</summary>
         Private Function CardCreateBody(ByVal row As Row, ByVal spec As CardTableSpec, ByVal card As DataRow) As Func(Of String, String, DateTime, String)
             If row.Family = "A" Then
-                Dim cr As New SilaBranchAccountCreate()
+                Dim cr As New VelratoBranchAccountCreate()
                 cr.ParentId = 0
-                If card.Table.Columns.Contains("TreeParentID") Then cr.ParentId = SilaBranchOutboxReader.Lng(card("TreeParentID"))
+                If card.Table.Columns.Contains("TreeParentID") Then cr.ParentId = VelratoBranchOutboxReader.Lng(card("TreeParentID"))
                 ' A parent above the tree mark has not reached the master yet.
                 If cr.ParentId > 0 AndAlso _treeMark >= 0 AndAlso cr.ParentId > _treeMark Then Throw New CardStaysException(ReasonNewCard)
                 cr.Name = TxtOf(card, "TreeName")
@@ -204,12 +204,12 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 cr.Address = TxtOf(card, "TreeAddress")
                 ' notes are cut to five hundred characters
                 cr.Note = Cut500(TxtOf(card, "TreeNote"))
-                If card.Table.Columns.Contains("CurrID") Then cr.CurrencyId = CInt(Math.Max(0L, SilaBranchOutboxReader.Lng(card("CurrID"))))
+                If card.Table.Columns.Contains("CurrID") Then cr.CurrencyId = CInt(Math.Max(0L, VelratoBranchOutboxReader.Lng(card("CurrID"))))
                 Return Function(typ, userToken, mt) cr.ApiJson(typ, userToken, mt)
             End If
             Dim c As New SilaOfflineItemCardCapture() With {.Name = TxtOf(card, "ItemName"), .Code = TxtOf(card, "ItemCode"), .CanSeePrice = True}
             ' The id is held to 0 … Int32.MaxValue before CInt.
-            If card.Table.Columns.Contains("ItemCategoryID") Then c.CategoryId = CInt(Math.Max(0L, Math.Min(2147483647L, SilaBranchOutboxReader.Lng(card("ItemCategoryID")))))
+            If card.Table.Columns.Contains("ItemCategoryID") Then c.CategoryId = CInt(Math.Max(0L, Math.Min(2147483647L, VelratoBranchOutboxReader.Lng(card("ItemCategoryID")))))
             ' The category goes by its reference when one is known.
             If c.CategoryId > 0 Then
                 Dim catName = CardRef("G", c.CategoryId)
@@ -229,7 +229,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 ' The default unit fills UnitName. Every other unit gets the line id u1, u2, … in
                 ' UnitID order, and the counter skips the default. For units 10 (default), 11 and
                 ' 12, UnitName comes from 10, u1 is 11 and u2 is 12.
-                If Convert.ToInt32(SilaBranchOutboxReader.Lng(r("IsDefault")), Inv) = 1 Then c.UnitName = Convert.ToString(r("UnitName"), Inv) Else n += 1 : c.Units.Add(New SilaOfflineItemUnit() With {.LineId = "u" & n.ToString(Inv), .Name = Convert.ToString(r("UnitName"), Inv), .Factor = Convert.ToString(r("Factor"), Inv)})
+                If Convert.ToInt32(VelratoBranchOutboxReader.Lng(r("IsDefault")), Inv) = 1 Then c.UnitName = Convert.ToString(r("UnitName"), Inv) Else n += 1 : c.Units.Add(New SilaOfflineItemUnit() With {.LineId = "u" & n.ToString(Inv), .Name = Convert.ToString(r("UnitName"), Inv), .Factor = Convert.ToString(r("Factor"), Inv)})
             Next
             ' With no default row, the lowest UnitID names the item and is also still listed as
             ' u1.
@@ -284,9 +284,9 @@ Partial Public NotInheritable Class SilaBranchOutbox
             ' their defaults.
             If dt.Rows.Count = 0 Then Return h
             Dim r As DataRow = dt.Rows(0)
-            h.Exists = True : h.Id = SilaBranchOutboxReader.Lng(r("Id")) : h.Sheet = SilaBranchOutboxReader.Lng(r("Sheet")) : h.Kind = CInt(SilaBranchOutboxReader.Lng(r("Kind"))) : h.Deleted = SilaBranchOutboxReader.Lng(r("Del")) <> 0 : h.Waiting = SilaBranchOutboxReader.Lng(r("Wait")) <> 0 : h.Busy = SilaBranchOutboxReader.Lng(r("Busy")) <> 0
-            h.QaidId = SilaBranchOutboxReader.Lng(r("QaidID")) : h.Legs = CInt(SilaBranchOutboxReader.Lng(r("Legs"))) : h.MoveLines = CInt(SilaBranchOutboxReader.Lng(r("MoveLines")))
-            h.UserNo = SilaBranchOutboxReader.Lng(r("UserNo")) : h.MaxAccount = SilaBranchOutboxReader.Lng(r("MaxAccount")) : h.MaxItem = SilaBranchOutboxReader.Lng(r("MaxItem"))
+            h.Exists = True : h.Id = VelratoBranchOutboxReader.Lng(r("Id")) : h.Sheet = VelratoBranchOutboxReader.Lng(r("Sheet")) : h.Kind = CInt(VelratoBranchOutboxReader.Lng(r("Kind"))) : h.Deleted = VelratoBranchOutboxReader.Lng(r("Del")) <> 0 : h.Waiting = VelratoBranchOutboxReader.Lng(r("Wait")) <> 0 : h.Busy = VelratoBranchOutboxReader.Lng(r("Busy")) <> 0
+            h.QaidId = VelratoBranchOutboxReader.Lng(r("QaidID")) : h.Legs = CInt(VelratoBranchOutboxReader.Lng(r("Legs"))) : h.MoveLines = CInt(VelratoBranchOutboxReader.Lng(r("MoveLines")))
+            h.UserNo = VelratoBranchOutboxReader.Lng(r("UserNo")) : h.MaxAccount = VelratoBranchOutboxReader.Lng(r("MaxAccount")) : h.MaxItem = VelratoBranchOutboxReader.Lng(r("MaxItem"))
             ' The save stamp falls back to DocumentDate and then to today. The time falls back to
             ' 12:00 when SaveTime is NULL or not a TimeSpan. So a document with only a
             ' DocumentDate is saved at noon on that day.

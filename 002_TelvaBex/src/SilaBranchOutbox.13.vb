@@ -22,15 +22,15 @@ Partial Public NotInheritable Class SilaBranchOutbox
             If stored.Rows.Count = 0 Then Return h
             Dim r = stored.Rows(0)
             h.Exists = True
-            h.Id = SilaBranchOutboxReader.Lng(r("Id"))
-            h.Sheet = SilaBranchOutboxReader.Lng(r("Sheet"))
+            h.Id = VelratoBranchOutboxReader.Lng(r("Id"))
+            h.Sheet = VelratoBranchOutboxReader.Lng(r("Sheet"))
             h.Kind = 25
-            h.Deleted = SilaBranchOutboxReader.Lng(r("Del")) <> 0L
-            h.Waiting = SilaBranchOutboxReader.Lng(r("Wait")) <> 0L
-            h.QaidId = SilaBranchOutboxReader.Lng(r("QaidID"))
-            h.Legs = CInt(SilaBranchOutboxReader.Lng(r("Legs")))
-            h.UserNo = SilaBranchOutboxReader.Lng(r("UserNo"))
-            h.MaxAccount = SilaBranchOutboxReader.Lng(r("MaxAccount"))
+            h.Deleted = VelratoBranchOutboxReader.Lng(r("Del")) <> 0L
+            h.Waiting = VelratoBranchOutboxReader.Lng(r("Wait")) <> 0L
+            h.QaidId = VelratoBranchOutboxReader.Lng(r("QaidID"))
+            h.Legs = CInt(VelratoBranchOutboxReader.Lng(r("Legs")))
+            h.UserNo = VelratoBranchOutboxReader.Lng(r("UserNo"))
+            h.MaxAccount = VelratoBranchOutboxReader.Lng(r("MaxAccount"))
             h.MaxItem = 0
             ' Save date falls back to the document date, then to today. A missing or non-TimeSpan
             ' save time becomes 12:00.
@@ -162,7 +162,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 Return
             End If
             Dim docNumber As String =
-                _reader.DocumentNumber(New SilaBranchOutboxDocument() With
+                _reader.DocumentNumber(New VelratoBranchOutboxDocument() With
                     {.Family = family.ToString(), .Kind = current.Kind,
                      .Sheet = current.Sheet, .Id = current.Id})
             ' A document number or sheet that can no longer be read falls back to the value
@@ -200,7 +200,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim kindName As String = Nothing
             If family = "T"c Then
                 kindName = "financialtxn.entry"
-            ElseIf Not SilaBranchOutboxReader.KindNames.TryGetValue(current.Kind, kindName) Then
+            ElseIf Not VelratoBranchOutboxReader.KindNames.TryGetValue(current.Kind, kindName) Then
                 Stay(row, ReasonKind)
                 Return
             End If
@@ -219,7 +219,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     Return
                 End If
             End If
-            Dim doc As New SilaBranchOutboxDocument() With
+            Dim doc As New VelratoBranchOutboxDocument() With
                 {.Family = family.ToString(), .Kind = current.Kind, .Sheet = current.Sheet,
                  .Id = current.Id, .DocDate = current.DocDate, .Saved = current.Saved}
             Dim shiftRef As String = Nothing
@@ -262,8 +262,8 @@ Partial Public NotInheritable Class SilaBranchOutbox
             ' Read once per builder. A missing table or mark row leaves both marks at 0.
             Dim mt = Table("SELECT TOP(1) ShiftMark, MemberMark FROM dbo.TblSilaBranchShiftMark WHERE Id = 1")
             If mt.Rows.Count = 0 Then Exit Sub
-            _shiftMark = SilaBranchOutboxReader.Lng(mt.Rows(0)("ShiftMark"))
-            _memberMark = SilaBranchOutboxReader.Lng(mt.Rows(0)("MemberMark"))
+            _shiftMark = VelratoBranchOutboxReader.Lng(mt.Rows(0)("ShiftMark"))
+            _memberMark = VelratoBranchOutboxReader.Lng(mt.Rows(0)("MemberMark"))
         End Sub
 
         Private Function ShiftRefOf(shiftId As Long, ByRef shiftRef As String, ByRef companyId As Long) _
@@ -312,7 +312,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 If(row.Family = "E", "SELECT ISNULL(ShiftID, 0) FROM dbo.TblEsal WHERE IDNumber = @k",
                    "SELECT ISNULL(ShiftID, 0) FROM dbo.TblQaidNo WHERE QaidID = @k"))
             Dim voucherShift As Long =
-                SilaBranchOutboxReader.Lng(ScalarOf(sql, "@k", row.KeyId))
+                VelratoBranchOutboxReader.Lng(ScalarOf(sql, "@k", row.KeyId))
             If voucherShift <= 0L Then Return False
             ReadShiftMarks()
             If _shiftMark < 0L Then Return False
@@ -341,7 +341,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         ''' close row is then bumped and the journal row is marked as having nothing to send.</summary>
         Private Function PokeShiftCloseOfJournal(row As Row) As Boolean
             If Not _hasShiftTables.Value Then Return False
-            Dim owner As Long = SilaBranchOutboxReader.Lng(ScalarOf(
+            Dim owner As Long = VelratoBranchOutboxReader.Lng(ScalarOf(
                 "SELECT TOP(1) x.ShiftID FROM (" &
                 "SELECT ShiftID FROM dbo.TblUserShiftAccountClose WHERE SettlementQaidID = @k" &
                 " UNION ALL SELECT ShiftID FROM dbo.TblUserShift" &
@@ -400,17 +400,17 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim agg As String = ShiftMomentText(sr("OpenDate"), sr("OpenTime"))
             ' The first ten characters of the moment text serve as the local date.
             Dim localDate As String = agg.Substring(0, 10)
-            Dim cash As String = SilaBranchOutboxReader.D3(SilaBranchOutboxReader.Dec(sr("Cash")))
+            Dim cash As String = VelratoBranchOutboxReader.D3(VelratoBranchOutboxReader.Dec(sr("Cash")))
             ' Bank is left empty unless a card box is set or the bank amount is nonzero.
-            Dim bank As String = If(SilaBranchOutboxReader.Lng(sr("CardBox")) > 0L _
-                OrElse SilaBranchOutboxReader.Dec(sr("Bank")) <> 0D,
-                SilaBranchOutboxReader.D3(SilaBranchOutboxReader.Dec(sr("Bank"))), "")
-            Dim numberText As String = SilaBranchOutboxReader.Txt(sr("ShiftNo"), 60)
-            Dim note As String = SilaBranchOutboxReader.Txt(sr("Note"), 500)
+            Dim bank As String = If(VelratoBranchOutboxReader.Lng(sr("CardBox")) > 0L _
+                OrElse VelratoBranchOutboxReader.Dec(sr("Bank")) <> 0D,
+                VelratoBranchOutboxReader.D3(VelratoBranchOutboxReader.Dec(sr("Bank"))), "")
+            Dim numberText As String = VelratoBranchOutboxReader.Txt(sr("ShiftNo"), 60)
+            Dim note As String = VelratoBranchOutboxReader.Txt(sr("Note"), 500)
             Dim body As Func(Of String, String, Date, String) =
                 Function(superseded, identity, now) ShiftOpenBody(
                     agg, numberText, superseded, identity, now, cash, bank, note)
-            SealShift(row, ShiftOpenKind, body, SilaBranchOutboxReader.Lng(sr("UserNo")), localDate)
+            SealShift(row, ShiftOpenKind, body, VelratoBranchOutboxReader.Lng(sr("UserNo")), localDate)
         End Sub
 
         Private Sub ProcessShiftJoin(row As Row)
@@ -426,20 +426,20 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim shiftRef As String = Nothing
             Dim shiftId As Long = 0L
             ' A join whose shift has no usable reference is held.
-            If Not ShiftRefOf(SilaBranchOutboxReader.Lng(mr("ShiftID")), shiftRef, shiftId) Then
+            If Not ShiftRefOf(VelratoBranchOutboxReader.Lng(mr("ShiftID")), shiftRef, shiftId) Then
                 Stay(row, ReasonKind) : Exit Sub
             End If
             Dim agg As String = ShiftMomentText(mr("JoinDate"), mr("JoinTime"))
             Dim localDate As String = agg.Substring(0, 10)
             Dim cash As String = SilaOfflinePayloads.Decimal3(
-                SilaBranchOutboxReader.D3(SilaBranchOutboxReader.Dec(mr("Cash"))))
-            Dim bank As String = If(SilaBranchOutboxReader.Lng(mr("CardBox")) > 0L _
-                OrElse SilaBranchOutboxReader.Dec(mr("Bank")) <> 0D,
-                SilaOfflinePayloads.Decimal3(SilaBranchOutboxReader.D3(SilaBranchOutboxReader.Dec(mr("Bank")))), "")
+                VelratoBranchOutboxReader.D3(VelratoBranchOutboxReader.Dec(mr("Cash"))))
+            Dim bank As String = If(VelratoBranchOutboxReader.Lng(mr("CardBox")) > 0L _
+                OrElse VelratoBranchOutboxReader.Dec(mr("Bank")) <> 0D,
+                SilaOfflinePayloads.Decimal3(VelratoBranchOutboxReader.D3(VelratoBranchOutboxReader.Dec(mr("Bank")))), "")
             Dim body As Func(Of String, String, Date, String) =
                 Function(superseded, identity, now) ShiftJoinBody(
                     agg, shiftRef, superseded, identity, now, cash, bank)
-            SealShift(row, ShiftJoinKind, body, SilaBranchOutboxReader.Lng(mr("UserNo")), localDate)
+            SealShift(row, ShiftJoinKind, body, VelratoBranchOutboxReader.Lng(mr("UserNo")), localDate)
         End Sub
 
 #End Region

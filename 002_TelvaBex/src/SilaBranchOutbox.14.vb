@@ -12,10 +12,10 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 "FROM dbo.TblUserShift s WHERE s.ShiftID = @k",
                 "@k", row.KeyId)
             Dim head As Header = New Header()
-            If st.Rows.Count = 1 Then head.UserNo = SilaBranchOutboxReader.Lng(st.Rows(0)("Closer"))
+            If st.Rows.Count = 1 Then head.UserNo = VelratoBranchOutboxReader.Lng(st.Rows(0)("Closer"))
             ' No shift row, or ShiftStatus 0, means there is no close to send. UserNo is set first
             ' so Gone gets the closer whenever the row exists.
-            If st.Rows.Count = 0 OrElse SilaBranchOutboxReader.Lng(st.Rows(0)("St")) = 0 Then
+            If st.Rows.Count = 0 OrElse VelratoBranchOutboxReader.Lng(st.Rows(0)("St")) = 0 Then
                 Gone(row, head)
                 Return
             End If
@@ -23,7 +23,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             ' the shift's own S row, is not yet built at its current ChangeNo in state 1, 2, 4 or
             ' 5. Settlement vouchers named by this shift's account close are not counted, because
             ' their document numbers are read below as journal_no.
-            If SilaBranchOutboxReader.Lng(ScalarOf("SELECT (SELECT COUNT(*) FROM dbo.TblFatora f" &
+            If VelratoBranchOutboxReader.Lng(ScalarOf("SELECT (SELECT COUNT(*) FROM dbo.TblFatora f" &
                            " JOIN dbo.TblSilaBranchOutbox o ON o.Family = 'F' AND o.KeyId = f.IDNumber" &
                            " WHERE f.ShiftID = @s AND NOT (ISNULL(o.BuiltChangeNo, -1) = o.ChangeNo AND o.State IN (1, 2, 4, 5))) +" &
                            " (SELECT COUNT(*) FROM dbo.TblEsal e" &
@@ -62,7 +62,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             ' The first ten characters are taken as the day. Substring throws if ShiftMomentText
             ' returns fewer.
             Dim cDay As String = cMs.Substring(0, 10)
-            Dim cNote As String = SilaBranchOutboxReader.Txt(st.Rows(0)("Note"), 500)
+            Dim cNote As String = VelratoBranchOutboxReader.Txt(st.Rows(0)("Note"), 500)
             Dim firstSheet As Long = 0
             Dim acc As JArray = New JArray()
             For Each r As DataRow In ac.Rows
@@ -70,18 +70,18 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 ' Only "Bank", in any case, gives bank. Every other type, including the default
                 ' Cash, is cash.
                 item("type") = If(String.Equals(CStr(r("AccountType")), "Bank", StringComparison.OrdinalIgnoreCase), "bank", "cash")
-                item("account_id") = SilaBranchOutboxReader.Lng(r("TreeID"))
+                item("account_id") = VelratoBranchOutboxReader.Lng(r("TreeID"))
                 item("counted") = Amount3(r("Counted"))
                 item("delivered") = Amount3(r("Delivered"))
                 item("book") = Amount3(r("Book"))
-                If SilaBranchOutboxReader.Lng(r("Settlement")) > 0 Then item("settlement_account_id") = SilaBranchOutboxReader.Lng(r("Settlement"))
-                Dim aNote As String = SilaBranchOutboxReader.Txt(r("Note"), 300)
+                If VelratoBranchOutboxReader.Lng(r("Settlement")) > 0 Then item("settlement_account_id") = VelratoBranchOutboxReader.Lng(r("Settlement"))
+                Dim aNote As String = VelratoBranchOutboxReader.Txt(r("Note"), 300)
                 If aNote.Length > 0 Then item("note") = aNote
-                Dim jNo As String = SilaBranchOutboxReader.Txt(r("JournalNo"), 60)
+                Dim jNo As String = VelratoBranchOutboxReader.Txt(r("JournalNo"), 60)
                 If jNo.Length > 0 Then item("journal_no") = jNo
                 ' The first non-zero journal sheet in ShiftAccountCloseID order becomes the
                 ' document sheet. Accounts without a settlement voucher give 0 and do not set it.
-                If firstSheet = 0 Then firstSheet = SilaBranchOutboxReader.Lng(r("JournalSheet"))
+                If firstSheet = 0 Then firstSheet = VelratoBranchOutboxReader.Lng(r("JournalSheet"))
                 acc.Add(item)
             Next
             Dim docSheet As Long = firstSheet
@@ -98,7 +98,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         ''' culture: 1.2345 gives "1.234", 1.2355 gives "1.236", and 5 gives "5.000".
         ''' </summary>
         Private Shared Function Amount3(ByVal value As Object) As String
-            Return Decimal.Round(SilaBranchOutboxReader.Dec(value), 3).ToString("0.000", Inv)
+            Return Decimal.Round(VelratoBranchOutboxReader.Dec(value), 3).ToString("0.000", Inv)
         End Function
 
         Private Function WorkOrderMark() As Long
@@ -145,7 +145,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Return InvoiceRef(sheet, id)
         End Function
 
-        Private Function WithWorkOrderFields(ByVal payload As String, ByVal d As SilaBranchOutboxDocument) As String
+        Private Function WithWorkOrderFields(ByVal payload As String, ByVal d As VelratoBranchOutboxDocument) As String
             ' A null payload passes through as null.
             If payload Is Nothing Then Return Nothing
 
@@ -163,7 +163,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 Case "F"
                     Dim t As DataTable = Table("SELECT TOP(1) ISNULL(GarmetraAmalID, 0) W FROM dbo.TblFatora WHERE" &
                         " FatoraID = @i AND DocumentType = @s", "@i", d.Id, "@s", d.Sheet)
-                    Dim w As Long = If(t.Rows.Count = 0, 0, SilaBranchOutboxReader.Lng(t.Rows(0)("W")))
+                    Dim w As Long = If(t.Rows.Count = 0, 0, VelratoBranchOutboxReader.Lng(t.Rows(0)("W")))
                     If w > 0 Then NameWorkOrder(EnsureHead(), w)
                     ' When TblDocumentLink does not exist, TOP(0) returns the same columns with no
                     ' rows, so the loop below sees no links.
@@ -178,23 +178,23 @@ Partial Public NotInheritable Class SilaBranchOutbox
                         Dim links As JArray = New JArray()
                         For Each row As DataRow In lk.Rows
                             Dim link As JObject = New JObject()
-                            Dim srcSheet As Long = SilaBranchOutboxReader.Lng(row("SourceDocType"))
-                            Dim srcId As Long = SilaBranchOutboxReader.Lng(row("SourceFatoraID"))
+                            Dim srcSheet As Long = VelratoBranchOutboxReader.Lng(row("SourceDocType"))
+                            Dim srcId As Long = VelratoBranchOutboxReader.Lng(row("SourceFatoraID"))
                             Dim ref As String = SourceRef(srcSheet, srcId)
                             If ref.Length > 0 Then
                                 link("source_ref") = ref
-                                link("source_line") = "h" & SilaBranchOutboxReader.Lng(row("SourceLineID")).ToString(Inv)
+                                link("source_line") = "h" & VelratoBranchOutboxReader.Lng(row("SourceLineID")).ToString(Inv)
                             Else
                                 link("source_sheet_id") = srcSheet
                                 link("source_id") = srcId
-                                link("source_line_id") = SilaBranchOutboxReader.Lng(row("SourceLineID"))
+                                link("source_line_id") = VelratoBranchOutboxReader.Lng(row("SourceLineID"))
                             End If
                             ' Line ids get an "h" prefix, for example TargetLineID 42 becomes
                             ' "h42". The source line gets the prefix too when the source has a
                             ' ref, and stays numeric otherwise.
-                            link("line_id") = "h" & SilaBranchOutboxReader.Lng(row("TargetLineID")).ToString(Inv)
-                            link("qty") = SilaBranchOutboxReader.D3(SilaBranchOutboxReader.Dec(row("Qty")))
-                            link("kind") = CInt(SilaBranchOutboxReader.Lng(row("LinkKind")))
+                            link("line_id") = "h" & VelratoBranchOutboxReader.Lng(row("TargetLineID")).ToString(Inv)
+                            link("qty") = VelratoBranchOutboxReader.D3(VelratoBranchOutboxReader.Dec(row("Qty")))
+                            link("kind") = CInt(VelratoBranchOutboxReader.Lng(row("LinkKind")))
                             links.Add(link)
                         Next
                         EnsureHead()("order_links") = links
@@ -202,24 +202,24 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 Case "E"
                     Dim t As DataTable = Table("SELECT TOP(1) ISNULL(GarmetraAmalID, 0) W FROM dbo.TblEsal WHERE" &
                         " EsalID = @i AND DocumentType = @s", "@i", d.Id, "@s", d.Sheet)
-                    Dim w As Long = If(t.Rows.Count = 0, 0, SilaBranchOutboxReader.Lng(t.Rows(0)("W")))
+                    Dim w As Long = If(t.Rows.Count = 0, 0, VelratoBranchOutboxReader.Lng(t.Rows(0)("W")))
                     If w > 0 Then NameWorkOrder(EnsureHead(), w)
                 Case "Q"
                     Dim q As DataTable = Table("SELECT TOP(1) QaidID FROM dbo.TblQaidNo WHERE DocumentID = @i" &
                         " AND DocumentType = @s", "@i", d.Id, "@s", d.Sheet)
                     If q.Rows.Count = 0 Then Exit Select
-                    Dim voucher As Long = SilaBranchOutboxReader.Lng(q.Rows(0)("QaidID"))
+                    Dim voucher As Long = VelratoBranchOutboxReader.Lng(q.Rows(0)("QaidID"))
 
                     Dim lines As DataTable = Table("SELECT ISNULL(GarmetraAmalID, 0) W FROM dbo.TblQaid WHERE" &
                         " QaidID = @q AND ISNULL(Del, 0) = 0 ORDER BY ISNULL(SilaLineOrder, 0), IDNumber", "@q", voucher)
-                    If lines.Rows.Cast(Of DataRow)().Any(Function(x) SilaBranchOutboxReader.Lng(x("W")) > 0) Then
+                    If lines.Rows.Cast(Of DataRow)().Any(Function(x) VelratoBranchOutboxReader.Lng(x("W")) > 0) Then
                         Dim arr As JArray = TryCast(EnsureHead()("lines"), JArray)
                         ' Work orders are matched to payload lines by position, which relies on
                         ' the SilaLineOrder, IDNumber order matching the "lines" array. When the
                         ' counts differ, no line is named.
                         If arr IsNot Nothing AndAlso arr.Count = lines.Rows.Count Then
                             For i As Integer = 0 To arr.Count - 1
-                                Dim w As Long = SilaBranchOutboxReader.Lng(lines.Rows(i)("W"))
+                                Dim w As Long = VelratoBranchOutboxReader.Lng(lines.Rows(i)("W"))
                                 If w > 0 Then NameWorkOrder(CType(arr(i), JObject), w)
                             Next
                         End If
@@ -235,7 +235,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     ' whose cost or close voucher is empty, so its result is ignored then.
                     If voucher > 0 AndAlso wo.Rows.Count = 1 Then
                         Dim role As JObject = New JObject()
-                        NameWorkOrder(role, SilaBranchOutboxReader.Lng(wo.Rows(0)("GarmetraAmalID")))
+                        NameWorkOrder(role, VelratoBranchOutboxReader.Lng(wo.Rows(0)("GarmetraAmalID")))
                         role("role") = CStr(wo.Rows(0)("R"))
                         EnsureHead()("work_order_role") = role
                     End If
@@ -285,8 +285,8 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim head As Header = New Header()
             If l.Rows.Count > 0 Then
                 head.Exists = True
-                head.Deleted = SilaBranchOutboxReader.Lng(l.Rows(0)("Del")) <> 0
-                head.UserNo = SilaBranchOutboxReader.Lng(l.Rows(0)("SaveUser"))
+                head.Deleted = VelratoBranchOutboxReader.Lng(l.Rows(0)("Del")) <> 0
+                head.UserNo = VelratoBranchOutboxReader.Lng(l.Rows(0)("SaveUser"))
             End If
 
             ' When SealWorkOrderDelete returns False for a deleted prior order, control falls
@@ -358,9 +358,9 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 orderDoc = 0
                 ' Only a create names its source order document, and only when the OrderFatoraID
                 ' column exists and is positive.
-                If Not isUpdate AndAlso master.Table.Columns.Contains("OrderFatoraID") AndAlso SilaBranchOutboxReader.Lng(master("OrderFatoraID")) > 0 Then
-                    orderSheet = SilaBranchOutboxReader.Lng(master("OrderSheetID"))
-                    orderDoc = SilaBranchOutboxReader.Lng(master("OrderFatoraID"))
+                If Not isUpdate AndAlso master.Table.Columns.Contains("OrderFatoraID") AndAlso VelratoBranchOutboxReader.Lng(master("OrderFatoraID")) > 0 Then
+                    orderSheet = VelratoBranchOutboxReader.Lng(master("OrderSheetID"))
+                    orderDoc = VelratoBranchOutboxReader.Lng(master("OrderFatoraID"))
                     orderRef = SourceRef(orderSheet, orderDoc)
                 End If
 
@@ -370,7 +370,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     CStr(Table("SELECT ISNULL(Ref, '') R FROM dbo.TblSilaBranchOutbox WHERE Family = @f AND KeyId = @k",
                     "@f", row.Family, "@k", row.KeyId).Rows(0)("R")), String.Empty)
 
-                orderNo = SilaBranchOutboxReader.Txt(master("DocumentNo"), 60)
+                orderNo = VelratoBranchOutboxReader.Txt(master("DocumentNo"), 60)
                 ' A null DocumentDate falls back to today's local date.
                 Dim orderDate As String = (If(IsDBNull(master("DocumentDate")), Date.Today, CDate(master("DocumentDate")))).ToString("yyyy-MM-dd", Inv)
 

@@ -10,11 +10,11 @@ Partial Public NotInheritable Class SilaBranchOutbox
             If runs.Rows.Count > 0 Then
                 g = runs.Rows(0)
                 head.Exists = True : head.Id = row.KeyId : Dim runStatus As String = Convert.ToString(g("RunStatus"), Inv).Trim()
-                head.Deleted = SilaBranchOutboxReader.Lng(g("Del")) <> 0 OrElse String.Equals(runStatus, "Cancelled", StringComparison.OrdinalIgnoreCase)
-                head.Waiting = Not String.Equals(runStatus, "Posted", StringComparison.OrdinalIgnoreCase) : head.QaidId = SilaBranchOutboxReader.Lng(g("QaidID")) : head.Legs = CInt(SilaBranchOutboxReader.Lng(g("Legs")))
+                head.Deleted = VelratoBranchOutboxReader.Lng(g("Del")) <> 0 OrElse String.Equals(runStatus, "Cancelled", StringComparison.OrdinalIgnoreCase)
+                head.Waiting = Not String.Equals(runStatus, "Posted", StringComparison.OrdinalIgnoreCase) : head.QaidId = VelratoBranchOutboxReader.Lng(g("QaidID")) : head.Legs = CInt(VelratoBranchOutboxReader.Lng(g("Legs")))
                 ' A negative PostedUser becomes 0, and 0 falls back to SaveUser.
-                head.UserNo = Math.Max(SilaBranchOutboxReader.Lng(ValueOf(g, "PostedUser")), 0L)
-                If head.UserNo = 0 Then head.UserNo = SilaBranchOutboxReader.Lng(ValueOf(g, "SaveUser"))
+                head.UserNo = Math.Max(VelratoBranchOutboxReader.Lng(ValueOf(g, "PostedUser")), 0L)
+                If head.UserNo = 0 Then head.UserNo = VelratoBranchOutboxReader.Lng(ValueOf(g, "SaveUser"))
                 head.DocDate = If(IsDBNull(g("PeriodEnd")), Date.Today, CDate(g("PeriodEnd")).Date)
                 Dim p As Object = ValueOf(g, "PostedDate") : head.Saved = If(p Is Nothing OrElse IsDBNull(p), head.DocDate, CDate(p).Date)
             End If
@@ -34,22 +34,22 @@ Partial Public NotInheritable Class SilaBranchOutbox
             If _treeMark >= 0 Then
                 Dim high As Long = 0
                 For Each r As DataRow In lines.Rows
-                    high = Math.Max(high, SilaBranchOutboxReader.Lng(r("TreeID")))
+                    high = Math.Max(high, VelratoBranchOutboxReader.Lng(r("TreeID")))
                 Next
                 For Each r As DataRow In components.Rows
-                    high = Math.Max(high, Math.Max(SilaBranchOutboxReader.Lng(r("DebitTreeID")), SilaBranchOutboxReader.Lng(r("CreditTreeID"))))
+                    high = Math.Max(high, Math.Max(VelratoBranchOutboxReader.Lng(r("DebitTreeID")), VelratoBranchOutboxReader.Lng(r("CreditTreeID"))))
                 Next
                 For Each r As DataRow In entries.Rows
-                    high = Math.Max(high, SilaBranchOutboxReader.Lng(r("TreeID")))
+                    high = Math.Max(high, VelratoBranchOutboxReader.Lng(r("TreeID")))
                 Next
                 If high > _treeMark Then Stay(row, ReasonNewCard) : Return
             End If
             ' If TblTreeStatic has no row, the expense account is sent as 0.
             Dim settings As DataTable = Table("SELECT TOP(1) ISNULL(TreeID_Moratabat, 0) E FROM dbo.TblTreeStatic")
             Dim model As New SilaBranchPayrollModel With {
-                .SheetId = SilaBranchOutboxReader.Lng(nos.Rows(0)("Sheet")), .PeriodStart = CDate(g("PeriodStart")).Date, .PeriodEnd = CDate(g("PeriodEnd")).Date,
+                .SheetId = VelratoBranchOutboxReader.Lng(nos.Rows(0)("Sheet")), .PeriodStart = CDate(g("PeriodStart")).Date, .PeriodEnd = CDate(g("PeriodEnd")).Date,
                 .PayrollGroup = Convert.ToString(ValueOf(g, "PayrollGroup"), Inv), .SourceMode = Convert.ToString(ValueOf(g, "SourceMode"), Inv), .Note = Convert.ToString(ValueOf(g, "RunNote"), Inv),
-                .RunNo = Convert.ToString(ValueOf(g, "RunNo"), Inv).Trim(), .ExpenseAccountId = If(settings.Rows.Count = 0, 0L, SilaBranchOutboxReader.Lng(settings.Rows(0)("E"))),
+                .RunNo = Convert.ToString(ValueOf(g, "RunNo"), Inv).Trim(), .ExpenseAccountId = If(settings.Rows.Count = 0, 0L, VelratoBranchOutboxReader.Lng(settings.Rows(0)("E"))),
                 .Lines = lines, .Components = components, .Journal = entries}
             ' The invariant culture and a fixed pattern keep the date text, and so the hash, the
             ' same on every machine.
@@ -58,7 +58,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             ' SealOrReplace gets the builder rather than a finished string, so it can build the
             ' payload again with its own ref, device and stamp.
             Dim canonical As Func(Of String, String, Date, String) =
-                Function(ref As String, device As String, stamp As Date) SilaBranchOutboxReader.Finish(SilaBranchOwnedPayloads.BuildPayroll(model, ref, device, stamp, docDate), "R", docNo, True, 0)
+                Function(ref As String, device As String, stamp As Date) VelratoBranchOutboxReader.Finish(SilaBranchOwnedPayloads.BuildPayroll(model, ref, device, stamp, docDate), "R", docNo, True, 0)
             ' The hash is taken over a payload built with a constant ref, device and stamp, so it
             ' depends only on the document's content. Rebuilding an unchanged run gives the same
             ' hash wherever and whenever it is sealed.
@@ -75,8 +75,8 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim head As New Header : Dim d As DataRow = Nothing
             If g.Rows.Count > 0 Then
                 d = g.Rows(0)
-                head.Exists = True : head.Id = row.KeyId : head.Deleted = SilaBranchOutboxReader.Lng(d("Del")) <> 0 : head.QaidId = SilaBranchOutboxReader.Lng(d("QaidID")) : head.Legs = CInt(SilaBranchOutboxReader.Lng(d("Legs")))
-                head.UserNo = SilaBranchOutboxReader.Lng(ValueOf(d, "SaveUser"))
+                head.Exists = True : head.Id = row.KeyId : head.Deleted = VelratoBranchOutboxReader.Lng(d("Del")) <> 0 : head.QaidId = VelratoBranchOutboxReader.Lng(d("QaidID")) : head.Legs = CInt(VelratoBranchOutboxReader.Lng(d("Legs")))
+                head.UserNo = VelratoBranchOutboxReader.Lng(ValueOf(d, "SaveUser"))
                 head.DocDate = If(IsDBNull(d("MovementDate")), Date.Today, CDate(d("MovementDate")).Date)
                 Dim s As Object = ValueOf(d, "SaveDate") : head.Saved = If(s Is Nothing OrElse IsDBNull(s), head.DocDate, CDate(s).Date)
             End If
@@ -85,19 +85,19 @@ Partial Public NotInheritable Class SilaBranchOutbox
             ' This is an ordinal, case-sensitive match, unlike RunStatus. Any other casing goes
             ' down the non-sale path.
             Dim sale As Boolean = String.Equals(movementType, "DirectSale", StringComparison.Ordinal)
-            Dim fixedAssetId As Long = SilaBranchOutboxReader.Lng(d("FixedAssetID"))
+            Dim fixedAssetId As Long = VelratoBranchOutboxReader.Lng(d("FixedAssetID"))
             Dim asset As DataTable = Table("SELECT TOP(1) * FROM dbo.TblFixedAsset WHERE FixedAssetID = @a", "@a", fixedAssetId)
             ' If the movement points at no asset row, it is held rather than dropped.
             If asset.Rows.Count = 0 Then Stay(row, ReasonKind) : Return
             Dim model As New SilaBranchAssetModel With {
-                .AssetId = fixedAssetId, .MovementType = movementType, .MovementDate = head.DocDate, .CostAmount = SilaBranchOutboxReader.Dec(d("CostAmount")), .AccumDepRelease = SilaBranchOutboxReader.Dec(d("AccumDepRelease")),
-                .BookValue = SilaBranchOutboxReader.Dec(d("BookValueAmount")), .Proceeds = SilaBranchOutboxReader.Dec(d("ProceedsAmount")), .Quantity = SilaBranchOutboxReader.Dec(d("Quantity")), .StoreId = SilaBranchOutboxReader.Lng(d("StoreID")),
-                .ItemId = SilaBranchOutboxReader.Lng(d("ItemID")), .UnitId = SilaBranchOutboxReader.Lng(d("UnitID")), .CostCenterId = SilaBranchOutboxReader.Lng(d("TreeCostID")), .IsPosted = SilaBranchOutboxReader.Lng(ValueOf(d, "IsPosted")) <> 0, .Note = Convert.ToString(ValueOf(d, "MovementNote"), Inv)}
+                .AssetId = fixedAssetId, .MovementType = movementType, .MovementDate = head.DocDate, .CostAmount = VelratoBranchOutboxReader.Dec(d("CostAmount")), .AccumDepRelease = VelratoBranchOutboxReader.Dec(d("AccumDepRelease")),
+                .BookValue = VelratoBranchOutboxReader.Dec(d("BookValueAmount")), .Proceeds = VelratoBranchOutboxReader.Dec(d("ProceedsAmount")), .Quantity = VelratoBranchOutboxReader.Dec(d("Quantity")), .StoreId = VelratoBranchOutboxReader.Lng(d("StoreID")),
+                .ItemId = VelratoBranchOutboxReader.Lng(d("ItemID")), .UnitId = VelratoBranchOutboxReader.Lng(d("UnitID")), .CostCenterId = VelratoBranchOutboxReader.Lng(d("TreeCostID")), .IsPosted = VelratoBranchOutboxReader.Lng(ValueOf(d, "IsPosted")) <> 0, .Note = Convert.ToString(ValueOf(d, "MovementNote"), Inv)}
             Dim config As DataRow = asset.Rows(0)
-            model.AssetTreeId = SilaBranchOutboxReader.Lng(ValueOf(config, "AssetTreeID")) : model.AccumTreeId = SilaBranchOutboxReader.Lng(ValueOf(config, "AccumDepTreeID")) : model.GainTreeId = SilaBranchOutboxReader.Lng(ValueOf(config, "GainTreeID")) : model.LossTreeId = SilaBranchOutboxReader.Lng(ValueOf(config, "LossTreeID"))
-            model.AssetCostCenterId = SilaBranchOutboxReader.Lng(ValueOf(config, "TreeCostID"))
+            model.AssetTreeId = VelratoBranchOutboxReader.Lng(ValueOf(config, "AssetTreeID")) : model.AccumTreeId = VelratoBranchOutboxReader.Lng(ValueOf(config, "AccumDepTreeID")) : model.GainTreeId = VelratoBranchOutboxReader.Lng(ValueOf(config, "GainTreeID")) : model.LossTreeId = VelratoBranchOutboxReader.Lng(ValueOf(config, "LossTreeID"))
+            model.AssetCostCenterId = VelratoBranchOutboxReader.Lng(ValueOf(config, "TreeCostID"))
             Dim figures As DataTable = Table(AssetFiguresSql, "@a", fixedAssetId, "@before", row.KeyId)
-            Dim capitalized As Decimal = SilaBranchOutboxReader.Dec(figures.Rows(0)("Capitalized")), disposed As Decimal = SilaBranchOutboxReader.Dec(figures.Rows(0)("Disposed")), released As Decimal = SilaBranchOutboxReader.Dec(figures.Rows(0)("Released")), depreciated As Decimal = SilaBranchOutboxReader.Dec(figures.Rows(0)("Dep"))
+            Dim capitalized As Decimal = VelratoBranchOutboxReader.Dec(figures.Rows(0)("Capitalized")), disposed As Decimal = VelratoBranchOutboxReader.Dec(figures.Rows(0)("Disposed")), released As Decimal = VelratoBranchOutboxReader.Dec(figures.Rows(0)("Released")), depreciated As Decimal = VelratoBranchOutboxReader.Dec(figures.Rows(0)("Dep"))
             ' Accumulated depreciation is floored at zero. For example, capitalized 1000, disposed
             ' 200, depreciated 150 and released 300 give cost 800, accumulated 0 and book value
             ' 800.
@@ -107,23 +107,23 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 If head.QaidId <= 0 OrElse head.Legs = 0 Then Throw New NotReadyException
                 Dim nos As DataTable = Table("SELECT DocumentType Sheet, ISNULL(DocumentNo, N'') DocumentNo FROM dbo.TblQaidNo WHERE QaidID = @q", "@q", head.QaidId)
                 If nos.Rows.Count = 0 Then Throw New NotReadyException
-                model.SheetId = SilaBranchOutboxReader.Lng(nos.Rows(0)("Sheet")) : docNo = Convert.ToString(nos.Rows(0)("DocumentNo"), Inv).Trim()
+                model.SheetId = VelratoBranchOutboxReader.Lng(nos.Rows(0)("Sheet")) : docNo = Convert.ToString(nos.Rows(0)("DocumentNo"), Inv).Trim()
                 model.Journal = Table("SELECT TreeID, ISNULL(TreeCostID,0) TreeCostID, ISNULL(ma,0) ma, ISNULL(da,0) da, ISNULL(Note, N'') Note FROM dbo.TblQaid WHERE QaidID = @q AND ISNULL(Del,0) = 0 ORDER BY IDNumber", "@q", head.QaidId)
                 If model.Journal.Rows.Count > 0 Then model.Note = Convert.ToString(model.Journal.Rows(0)("Note"), Inv)
                 ' The proceeds account is the first journal leg's account only when there are
                 ' proceeds and a journal. Otherwise it is the asset account.
-                model.ProceedsTreeId = If(model.Proceeds > 0 AndAlso model.Journal.Rows.Count > 0, SilaBranchOutboxReader.Lng(model.Journal.Rows(0)("TreeID")), model.AssetTreeId)
+                model.ProceedsTreeId = If(model.Proceeds > 0 AndAlso model.Journal.Rows.Count > 0, VelratoBranchOutboxReader.Lng(model.Journal.Rows(0)("TreeID")), model.AssetTreeId)
                 ' For a sale, only the journal's accounts are checked against the mark.
-                If _treeMark >= 0 AndAlso model.Journal.Rows.Cast(Of DataRow)().Any(Function(x) SilaBranchOutboxReader.Lng(x("TreeID")) > _treeMark) Then Stay(row, ReasonNewCard) : Return
+                If _treeMark >= 0 AndAlso model.Journal.Rows.Cast(Of DataRow)().Any(Function(x) VelratoBranchOutboxReader.Lng(x("TreeID")) > _treeMark) Then Stay(row, ReasonNewCard) : Return
             Else
                 ' A movement that is not a sale but carries a journal or an invoice link is held
                 ' as the wrong kind.
-                If SilaBranchOutboxReader.Lng(d("QaidID")) <> 0 OrElse SilaBranchOutboxReader.Lng(ValueOf(d, "FatoraID")) <> 0 Then Stay(row, ReasonKind) : Return
+                If VelratoBranchOutboxReader.Lng(d("QaidID")) <> 0 OrElse VelratoBranchOutboxReader.Lng(ValueOf(d, "FatoraID")) <> 0 Then Stay(row, ReasonKind) : Return
                 ' The item mark applies only to movements that are not sales.
                 If _itemMark >= 0 AndAlso model.ItemId > _itemMark Then Stay(row, ReasonNewCard) : Return
             End If
             Dim kind As String = If(sale, AssetSaleKind, AssetMovementKind) : Dim docDate As String = head.Saved.ToString("yyyy-MM-dd", Inv)
-            Dim canonical As Func(Of String, String, Date, String) = Function(ref As String, device As String, stamp As Date) SilaBranchOutboxReader.Finish(SilaBranchOwnedPayloads.BuildAsset(model, sale, ref, device, stamp, docDate), "V", docNo, False, 0)
+            Dim canonical As Func(Of String, String, Date, String) = Function(ref As String, device As String, stamp As Date) VelratoBranchOutboxReader.Finish(SilaBranchOwnedPayloads.BuildAsset(model, sale, ref, device, stamp, docDate), "V", docNo, False, 0)
             Dim unsealed As String = canonical.Invoke("0-00", "00", FixedStamp)
             Dim hash As String = SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(unsealed))) : Dim userNo As Integer = CInt(Math.Max(0L, Math.Min(Integer.MaxValue, head.UserNo)))
             SealOrReplace(row, kind, canonical, userNo, docDate, hash, head)

@@ -49,7 +49,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             End If
         End Sub
 
-        Friend Function ansn(ByVal c As SqlClient.SqlConnection, ByVal t As SqlClient.SqlTransaction) As SilaOrderPricingResult
+        Friend Function ansn(ByVal c As SqlClient.SqlConnection, ByVal t As SqlClient.SqlTransaction) As VelratoOrderPricingResult
             Return SilaOrderPricingService.PriceOrder(c, t, ansj, ansk, ansl, ansm, Nothing)
         End Function
     End Class
@@ -64,7 +64,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         End Sub
 
         Friend Function ansp(ByVal x As Data.DataRow) As Boolean
-            Return SilaBranchOutboxReader.Lng(x("KeyId")) = anso
+            Return VelratoBranchOutboxReader.Lng(x("KeyId")) = anso
         End Function
     End Class
 
@@ -265,7 +265,7 @@ Public NotInheritable Class SilaBranchOutboxHost
     ''' </summary>
     Public Shared Function StoreKeyFor(ByVal branchConnectionString As String) As String
         Dim builder As New SqlConnectionStringBuilder(branchConnectionString)
-        Dim server As String = SilaOfflineStore.NormalizeLocalServer(builder.DataSource)
+        Dim server As String = VelratoOfflineStore.NormalizeLocalServer(builder.DataSource)
         Dim key As String = SilaOfflineDesk.CompanyKeyFor(server, builder.InitialCatalog, StoreCompanyId)
         If Not String.Equals(server, builder.DataSource, StringComparison.Ordinal) Then
             Try
@@ -368,7 +368,7 @@ Public NotInheritable Class SilaBranchOutboxHost
                 End If
                 Dim failure As String = String.Empty
                 Dim mirrorFailures As Integer = 0
-                Using store As SilaOfflineStore = SilaBranchMachineStore.TryOpen(storeKey, failure, True)
+                Using store As VelratoOfflineStore = SilaBranchMachineStore.TryOpen(storeKey, failure, True)
                     If store Is Nothing Then
                         Return
                     End If
@@ -399,11 +399,11 @@ End Class
 Public NotInheritable Class SilaBranchOutboxGate
     Implements ISilaBranchOutboxGate
 
-    Public Function IsSafeToRefresh(ByVal branchConnectionString As String) As SilaBranchRefreshSafety Implements ISilaBranchOutboxGate.IsSafeToRefresh
-        Dim result As New SilaBranchRefreshSafety()
+    Public Function IsSafeToRefresh(ByVal branchConnectionString As String) As VelratoBranchRefreshSafety Implements ISilaBranchOutboxGate.IsSafeToRefresh
+        Dim result As New VelratoBranchRefreshSafety()
         Using connection As New SqlConnection(branchConnectionString)
             connection.Open()
-            Dim server As SilaBranchServerRow = SilaBranchServerStore.TryRead(connection, Nothing)
+            Dim server As VelratoBranchServerRow = SilaBranchServerStore.TryRead(connection, Nothing)
             ' A database with no branch server row has nothing that could be lost, so it
             ' counts as safe.
             If server Is Nothing Then

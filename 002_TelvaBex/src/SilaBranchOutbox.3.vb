@@ -78,12 +78,12 @@ Partial Public Module SilaBranchOutbox
     End Function
 
     Public Function RunOnce(ByVal branchConnectionString As String,
-                            ByVal store As SilaOfflineStore,
+                            ByVal store As VelratoOfflineStore,
                             Optional ByVal settleSeconds As Integer = 5,
                             Optional ByVal maxRows As Integer = 500) As SilaBranchOutboxRunResult
 
         Dim result As New SilaBranchOutboxRunResult()
-        Dim server As SilaBranchServerRow
+        Dim server As VelratoBranchServerRow
         Dim treeWatermark As Long = -1
         Dim itemWatermark As Long = -1
         Dim companyVersion As String = String.Empty
@@ -140,13 +140,13 @@ Partial Public Module SilaBranchOutbox
     End Function
 
     Public Sub MirrorStates(ByVal branchConnectionString As String,
-                            ByVal store As SilaOfflineStore)
+                            ByVal store As VelratoOfflineStore)
         If store Is Nothing OrElse Not store.IsProvisioned Then
             Return
         End If
         Using connection As New SqlConnection(branchConnectionString)
             connection.Open()
-            Dim server As SilaBranchServerRow = SilaBranchServerStore.TryRead(connection, Nothing)
+            Dim server As VelratoBranchServerRow = SilaBranchServerStore.TryRead(connection, Nothing)
             If server Is Nothing OrElse Not CaptureInstalled(connection, Nothing) Then
                 Return
             End If

@@ -49,13 +49,13 @@ Partial Public NotInheritable Class SilaBranchOutbox
         Return hex.Substring(0, 8) & "-" & hex.Substring(8, 4) & "-" & hex.Substring(12, 4) & "-" & hex.Substring(16, 4) & "-" & hex.Substring(20, 12)
     End Function
 
-    Public Shared Function Release(branchConnectionString As String, store As SilaOfflineStore, family As String, keyId As Long,
+    Public Shared Function Release(branchConnectionString As String, store As VelratoOfflineStore, family As String, keyId As Long,
                             userNo As Long) As String
         If store Is Nothing OrElse Not store.IsProvisioned Then Return "note_failed"
         Using conn As New SqlConnection(branchConnectionString)
             conn.Open()
             If Not CaptureInstalled(conn, Nothing) Then Return "not_held"
-            Dim identity As SilaBranchServerRow = SilaBranchServerStore.TryRead(conn, Nothing)
+            Dim identity As VelratoBranchServerRow = SilaBranchServerStore.TryRead(conn, Nothing)
             If identity Is Nothing Then Return "not_held"
             Dim dt As DataTable = Nothing
             Using cmd As New SqlCommand("SELECT TOP(1) ISNULL(o.Seq,0) Seq, ISNULL(o.Ref,'') Ref, ISNULL(o.RequestId, CAST(CAST(0 AS binary(16)) AS uniqueidentifier)) RequestId, " &

@@ -26,10 +26,10 @@ Partial Public NotInheritable Class SilaBranchOutbox
                                               orderSheet As Long, orderId As Long,
                                               prices As Dictionary(Of Long, Decimal), actor As Long,
                                               Optional pricing As Func(Of SqlConnection, SqlTransaction,
-                                                                        SilaOrderPricingResult) = Nothing _
-                                              ) As SilaOrderPricingResult
-        Dim notReady = Function(line As String) New SilaOrderPricingResult() With {.Message = line}
-        Dim applyPricing = If(pricing, New Func(Of SqlConnection, SqlTransaction, SilaOrderPricingResult)(
+                                                                        VelratoOrderPricingResult) = Nothing _
+                                              ) As VelratoOrderPricingResult
+        Dim notReady = Function(line As String) New VelratoOrderPricingResult() With {.Message = line}
+        Dim applyPricing = If(pricing, New Func(Of SqlConnection, SqlTransaction, VelratoOrderPricingResult)(
             Function(pricingConnection As SqlConnection, pricingTransaction As SqlTransaction) _
                 SilaOrderPricingOutbox.ApplyOrderPricingLine(pricingConnection, pricingTransaction,
                                                              orderSheet, orderId, prices, actor)))
@@ -59,7 +59,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         For Each row As DataRow In documents.Rows
             ' Only the order's own row sets cardId. If several rows match, the largest IDNumber
             ' wins.
-            If SilaBranchOutboxReader.Lng(row("Sheet")) = orderSheet AndAlso SilaBranchOutboxReader.Lng(row("Id")) = orderId Then cardId = Math.Max(cardId, SilaBranchOutboxReader.Lng(row("IDNumber")))
+            If VelratoBranchOutboxReader.Lng(row("Sheet")) = orderSheet AndAlso VelratoBranchOutboxReader.Lng(row("Id")) = orderId Then cardId = Math.Max(cardId, VelratoBranchOutboxReader.Lng(row("IDNumber")))
         Next
         ' Without a positive card id, pricing runs directly, with no outbox checks and nothing
         ' queued.
@@ -70,11 +70,11 @@ Partial Public NotInheritable Class SilaBranchOutbox
         Dim watermarkChildren As New List(Of Long)()
         Dim documentPairs As New List(Of String)()
         For Each row As DataRow In documents.Rows
-            Dim id As Long = SilaBranchOutboxReader.Lng(row("IDNumber"))
+            Dim id As Long = VelratoBranchOutboxReader.Lng(row("IDNumber"))
             ' Every document, waiting or not, joins the journal-entry match. Only non-waiting
             ' documents are checked against the outbox below.
-            documentPairs.Add("(" & SilaBranchOutboxReader.Lng(row("Sheet")).ToString(Inv) & "," & SilaBranchOutboxReader.Lng(row("Id")).ToString(Inv) & ")")
-            If SilaBranchOutboxReader.Lng(row("Wait")) = 0 Then
+            documentPairs.Add("(" & VelratoBranchOutboxReader.Lng(row("Sheet")).ToString(Inv) & "," & VelratoBranchOutboxReader.Lng(row("Id")).ToString(Inv) & ")")
+            If VelratoBranchOutboxReader.Lng(row("Wait")) = 0 Then
                 If id <= watermark Then Return notReady(SeededOrderPricingLine)
                 watermarkChildren.Add(id)
             End If
@@ -95,7 +95,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             Dim state As Integer = Convert.ToInt32(item("State"), Inv)
             ' The row must be fully built, in state 1 or 5, and carry a Ref. Otherwise its send is
             ' still in progress.
-            If SilaBranchOutboxReader.Lng(item("Built")) <> SilaBranchOutboxReader.Lng(item("ChangeNo")) _
+            If VelratoBranchOutboxReader.Lng(item("Built")) <> VelratoBranchOutboxReader.Lng(item("ChangeNo")) _
                OrElse ((state <> 1 AndAlso state <> 5) OrElse CStr(item("Ref")).Length = 0) Then
                 Return notReady(PricingNotReadyLine)
             End If
@@ -116,8 +116,8 @@ Partial Public NotInheritable Class SilaBranchOutbox
         ' These are the journal entries that existed before pricing.
         Dim consumed As New HashSet(Of Long)
         For Each row As DataRow In receipts.Rows
-            consumed.Add(SilaBranchOutboxReader.Lng(row("QaidID")))
-            If SilaBranchOutboxReader.Lng(row("ChangeNo")) >= 0 AndAlso SilaBranchOutboxReader.Lng(row("Built")) <> SilaBranchOutboxReader.Lng(row("ChangeNo")) Then
+            consumed.Add(VelratoBranchOutboxReader.Lng(row("QaidID")))
+            If VelratoBranchOutboxReader.Lng(row("ChangeNo")) >= 0 AndAlso VelratoBranchOutboxReader.Lng(row("Built")) <> VelratoBranchOutboxReader.Lng(row("ChangeNo")) Then
                 Return notReady(PricingNotReadyLine)
             End If
         Next
@@ -144,7 +144,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         Dim consumedIds As New List(Of Long)(consumed)
         Dim claimed As New List(Of Long)()
         For Each row As DataRow In carried.Rows
-            Dim query As Long = SilaBranchOutboxReader.Lng(row("QaidID"))
+            Dim query As Long = VelratoBranchOutboxReader.Lng(row("QaidID"))
             If Not consumed.Contains(query) Then claimed.Add(query)
         Next
         If consumedIds.Count > 0 Then

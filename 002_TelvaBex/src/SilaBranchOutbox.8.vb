@@ -168,7 +168,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
     End Function
 
     ' ===== حدّ المراجعة: أقدم تاريخ بين أحدث 3 تواريخ لمستندات الفرع بعد علامة العقد =====
-    Friend Shared Function ReconcileWindowStart(branchConnectionString As String, contract As SilaBranchServerRow) As Date?
+    Friend Shared Function ReconcileWindowStart(branchConnectionString As String, contract As VelratoBranchServerRow) As Date?
         If contract Is Nothing Then
             Return Nothing
         End If
@@ -219,8 +219,8 @@ Partial Public NotInheritable Class SilaBranchOutbox
         Return " AND EXISTS (SELECT 1 FROM dbo.TblSheet s WHERE s.SheetID = " & alias1 & ".DocumentType AND s.DocumentType = 11)"
     End Function
 
-    Friend Shared Function ReconcileRows(branchConnectionString As String, fromDate As Date) As List(Of SilaBranchReconcileRow)
-        Dim result = New List(Of SilaBranchReconcileRow)()
+    Friend Shared Function ReconcileRows(branchConnectionString As String, fromDate As Date) As List(Of VelratoBranchReconcileRow)
+        Dim result = New List(Of VelratoBranchReconcileRow)()
         Using connection As New SqlConnection(branchConnectionString)
             connection.Open()
             If Not CaptureInstalled(connection, Nothing) Then
@@ -262,7 +262,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 cmd.Parameters.Add("@from", SqlDbType.Date).Value = fromDate
                 Using rd As SqlDataReader = cmd.ExecuteReader()
                     While rd.Read()
-                        result.Add(New SilaBranchReconcileRow With {
+                        result.Add(New VelratoBranchReconcileRow With {
                             .Family = rd.GetString(0),
                             .KeyId = Convert.ToInt64(rd.GetValue(1), Inv),
                             .RequestId = rd.GetGuid(2),
@@ -280,7 +280,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         Return result
     End Function
 
-    Friend Shared Function ReconcileAddUnrecorded(branchConnectionString As String, contract As SilaBranchServerRow, fromDate As Date) As Integer
+    Friend Shared Function ReconcileAddUnrecorded(branchConnectionString As String, contract As VelratoBranchServerRow, fromDate As Date) As Integer
         If contract Is Nothing Then
             Return 0
         End If

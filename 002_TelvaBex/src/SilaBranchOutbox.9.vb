@@ -46,12 +46,12 @@ Partial Public NotInheritable Class SilaBranchOutbox
         End Function)
 
         Private ReadOnly _cs As String
-        Private ReadOnly _store As SilaOfflineStore
-        Private ReadOnly _contract As SilaBranchServerRow
+        Private ReadOnly _store As VelratoOfflineStore
+        Private ReadOnly _contract As VelratoBranchServerRow
         Private ReadOnly _treeMark As Long
         Private ReadOnly _itemMark As Long
         Private ReadOnly _result As SilaBranchOutboxRunResult
-        Private ReadOnly _reader As SilaBranchOutboxReader
+        Private ReadOnly _reader As VelratoBranchOutboxReader
         Private ReadOnly _hasBusyUntil As Lazy(Of Boolean) =
         New Lazy(Of Boolean)(Function()
             Return Table("SELECT 1 WHERE COL_LENGTH(N'dbo.TblFatora', N'FatoraBusyUntil') IS NOT NULL").Rows.Count = 1
@@ -188,12 +188,12 @@ Partial Public NotInheritable Class SilaBranchOutbox
         Private _workOrderMarkRead As Boolean
         Private _workOrderMark As Long = -1
 
-        Public Sub New(cs As String, store As SilaOfflineStore,
-                       contract As SilaBranchServerRow, treeMark As Long, itemMark As Long,
+        Public Sub New(cs As String, store As VelratoOfflineStore,
+                       contract As VelratoBranchServerRow, treeMark As Long, itemMark As Long,
                        result As SilaBranchOutboxRunResult)
             _cs = cs : _store = store : _contract = contract
             _treeMark = treeMark : _itemMark = itemMark : _result = result
-            _reader = New SilaBranchOutboxReader(cs) With {
+            _reader = New VelratoBranchOutboxReader(cs) With {
                 .InvoiceRefOf = AddressOf InvoiceRef,
                 .AccountRefOf = Function(accountId) CardRef("A", accountId),
                 .PartyRefOf = AddressOf PartyRefOfAccount,
@@ -337,7 +337,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
             ' empty subpack, each after a tab.
             For Each b As DataRow In SlabBarcodeRows(itemId).Rows
                 sb.Append(Convert.ToString(b("Code"), Inv)).
-                        Append("|"c).Append(SilaBranchOutboxReader.Lng(b("Unit")).ToString(Inv))
+                        Append("|"c).Append(VelratoBranchOutboxReader.Lng(b("Unit")).ToString(Inv))
                 For Each x In SlabValuesOf(b)
                     sb.Append(vbTab).Append(x)
                 Next

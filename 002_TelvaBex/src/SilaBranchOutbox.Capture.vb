@@ -145,7 +145,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                      "DECLARE @r int; EXEC @r = sys.sp_getapplock @Resource = N'Sila.BranchOutbox', " &
                      "@LockMode = N'Exclusive', @LockOwner = N'Transaction', @LockTimeout = 15000; " &
                      "IF @r < 0 THROW 51000, N'busy', 1;")
-                Dim identity As SilaBranchServerRow = SilaBranchServerStore.TryRead(connection, transaction)
+                Dim identity As VelratoBranchServerRow = SilaBranchServerStore.TryRead(connection, transaction)
                 ' Without a branch identity nothing is installed and False is returned.
                 If identity Is Nothing Then transaction.Rollback() : Return False
                 ' The fast path needs both the version tag and enough enabled capture triggers. A

@@ -299,7 +299,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
         End Select
     End Function
 
-    Friend Shared Function CompanyRefusesWaste(kindName As String, reader As SilaBranchOutboxReader, d As SilaBranchOutboxDocument, companyVersion As String) As Boolean
+    Friend Shared Function CompanyRefusesWaste(kindName As String, reader As VelratoBranchOutboxReader, d As VelratoBranchOutboxDocument, companyVersion As String) As Boolean
         If reader Is Nothing OrElse Not CompanyRefusesKind(kindName & MarbleWasteFieldKey, companyVersion) Then Return False
         Return reader.HasMarbleWasteItems(d)
     End Function

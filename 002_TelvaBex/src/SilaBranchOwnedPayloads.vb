@@ -113,10 +113,10 @@ Public NotInheritable Class SilaBranchOwnedPayloads
         If journal Is Nothing Then Return lines
         For Each r As DataRow In journal.Rows
             lines.Add(New JObject From {
-                {"account_id", SilaBranchOutboxReader.Lng(r("TreeID"))},
-                {"cost_center_id", SilaBranchOutboxReader.Lng(r("TreeCostID"))},
-                {"debit", Money(SilaBranchOutboxReader.Dec(r("ma")))},
-                {"credit", Money(SilaBranchOutboxReader.Dec(r("da")))}
+                {"account_id", VelratoBranchOutboxReader.Lng(r("TreeID"))},
+                {"cost_center_id", VelratoBranchOutboxReader.Lng(r("TreeCostID"))},
+                {"debit", Money(VelratoBranchOutboxReader.Dec(r("ma")))},
+                {"credit", Money(VelratoBranchOutboxReader.Dec(r("da")))}
             })
         Next
         Return lines

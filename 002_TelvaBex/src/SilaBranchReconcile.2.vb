@@ -45,7 +45,7 @@ Public NotInheritable Class SilaBranchReconcile
     Private Shared _nextMirrorNoteUtc As DateTime = DateTime.MinValue
 
     Friend Shared Sub RunIfDue(ByVal branchConnectionString As String, ByVal companyConnectionString As String, _
-                        ByVal store As SilaOfflineStore, ByVal sentSomething As Boolean)
+                        ByVal store As VelratoOfflineStore, ByVal sentSomething As Boolean)
         ' Only one run at a time. A concurrent caller returns at once instead of waiting, and the
         ' Finally always clears the flag.
         If Threading.Interlocked.Exchange(_busy, 1) = 1 Then Return
@@ -101,11 +101,11 @@ Public NotInheritable Class SilaBranchReconcile
     End Sub
 
     Public Shared Function Run(ByVal branchConnectionString As String, ByVal companyConnectionString As String, _
-                               ByVal store As SilaOfflineStore) As SilaBranchReconcileResult
+                               ByVal store As VelratoOfflineStore) As SilaBranchReconcileResult
         Dim watch As Stopwatch = Stopwatch.StartNew()
         Dim result As New SilaBranchReconcileResult() With {.CheckedUtc = DateTime.UtcNow}
         Try
-            Dim contract As SilaBranchServerRow = SilaBranchServerStore.TryRead(branchConnectionString)
+            Dim contract As VelratoBranchServerRow = SilaBranchServerStore.TryRead(branchConnectionString)
             If contract Is Nothing OrElse Not contract.IsActive Then result.Status = "not_branch" : Return result
 
             Dim fromUtc As DateTime? = SilaBranchOutbox.ReconcileWindowStart(branchConnectionString, contract)
@@ -127,14 +127,14 @@ Public NotInheritable Class SilaBranchReconcile
                 Next i
             End If
 
-            Dim rows As List(Of SilaBranchReconcileRow) = SilaBranchOutbox.ReconcileRows(branchConnectionString, fromUtc.Value)
+            Dim rows As List(Of VelratoBranchReconcileRow) = SilaBranchOutbox.ReconcileRows(branchConnectionString, fromUtc.Value)
             result.Compared = rows.Count
 
             ' Nothing when there is no provisioned store. Rows then keep their outbox send state.
             Dim states As Dictionary(Of Long, SilaOfflineStateInfo) = StatesOf(store)
 
-            Dim ask As New List(Of SilaBranchReconcileRow)()
-            For Each row As SilaBranchReconcileRow In rows
+            Dim ask As New List(Of VelratoBranchReconcileRow)()
+            For Each row As VelratoBranchReconcileRow In rows
                 Dim state As String = row.SendState
                 Dim info As SilaOfflineStateInfo = Nothing
                 ' The local offline state, when present, overrides the outbox send state.
@@ -172,7 +172,7 @@ Public NotInheritable Class SilaBranchReconcile
         Return result
     End Function
 
-    Private Shared Function StatesOf(ByVal store As SilaOfflineStore) As Dictionary(Of Long, SilaOfflineStateInfo)
+    Private Shared Function StatesOf(ByVal store As VelratoOfflineStore) As Dictionary(Of Long, SilaOfflineStateInfo)
         If store Is Nothing OrElse Not store.IsProvisioned Then Return Nothing
         Dim map As New Dictionary(Of Long, SilaOfflineStateInfo)()
         For Each info As SilaOfflineStateInfo In store.ListStates()
@@ -182,9 +182,9 @@ Public NotInheritable Class SilaBranchReconcile
         Return map
     End Function
 
-    Private Shared Sub Judge(ByVal branchConnectionString As String, ByVal store As SilaOfflineStore, _
+    Private Shared Sub Judge(ByVal branchConnectionString As String, ByVal store As VelratoOfflineStore, _
                              ByVal states As Dictionary(Of Long, SilaOfflineStateInfo), _
-                             ByVal ask As List(Of SilaBranchReconcileRow), _
+                             ByVal ask As List(Of VelratoBranchReconcileRow), _
                              ByVal answers As Dictionary(Of Guid, Answer), _
                              ByVal result As SilaBranchReconcileResult)
         Dim mailed As List(Of Long())
@@ -192,7 +192,7 @@ Public NotInheritable Class SilaBranchReconcile
         ' mailed stays Nothing when the mailbox is disabled, the store is missing, or no ranges
         ' were mailed.
         If SilaBranchMailboxSettings.Enabled(branchConnectionString) Then mailed = MailedToCloud(store)
-        For Each row As SilaBranchReconcileRow In ask
+        For Each row As VelratoBranchReconcileRow In ask
             Dim answer As Answer = Nothing
             If Not answers.TryGetValue(row.RequestId, answer) Then
                 ' A deposited entry whose seq lies inside a mailed range counts as on the way, not
@@ -295,14 +295,14 @@ Public NotInheritable Class SilaBranchReconcile
         Return False
     End Function
 
-    Private Shared Function MailedToCloud(ByVal store As SilaOfflineStore) As List(Of Long())
+    Private Shared Function MailedToCloud(ByVal store As VelratoOfflineStore) As List(Of Long())
         If store Is Nothing OrElse Not store.IsProvisioned Then Return Nothing
         Dim ranges As List(Of Long()) = SilaBranchMailboxTransport.MailedRanges(store.Folder)
         If ranges.Count = 0 Then Return Nothing
         Return ranges
     End Function
 
-    Private Shared Function LineOf(ByVal row As SilaBranchReconcileRow, ByVal why As String) As SilaBranchReconcileLine
+    Private Shared Function LineOf(ByVal row As VelratoBranchReconcileRow, ByVal why As String) As SilaBranchReconcileLine
         Return New SilaBranchReconcileLine() _
             With {.Family = row.Family, .KindName = row.KindName,
                   .Number = row.Number, .DocDate = row.DocDate, .Why = why}
@@ -340,7 +340,7 @@ Public NotInheritable Class SilaBranchReconcile
 
     Public Shared Function ProbeCompany(ByVal companyConnectionString As String, _
                                         ByVal family As String, ByVal requestId As Guid) As String
-        Dim ask As New List(Of SilaBranchReconcileRow) From {New SilaBranchReconcileRow() With {.Family = family, .RequestId = requestId}}
+        Dim ask As New List(Of VelratoBranchReconcileRow) From {New VelratoBranchReconcileRow() With {.Family = family, .RequestId = requestId}}
         Dim answers As New Dictionary(Of Guid, Answer)()
         Dim read As String
         read = ReadCompany(companyConnectionString, ask, answers)
@@ -354,7 +354,7 @@ Public NotInheritable Class SilaBranchReconcile
     End Function
 
     Private Shared Function ReadCompany(ByVal companyConnectionString As String, _
-                                        ByVal ask As List(Of SilaBranchReconcileRow), _
+                                        ByVal ask As List(Of VelratoBranchReconcileRow), _
                                         ByVal answers As Dictionary(Of Guid, Answer)) As String
         Try
             Using company As New SqlConnection(companyConnectionString)
@@ -369,14 +369,14 @@ Public NotInheritable Class SilaBranchReconcile
                             ' This removes the T rows from the same list Judge walks afterwards,
                             ' so when the company has no TblFinancialTxn table those documents are
                             ' neither compared, counted on the way, nor listed.
-                            ask.RemoveAll(Function(r As SilaBranchReconcileRow) r.Family = "T")
+                            ask.RemoveAll(Function(r As VelratoBranchReconcileRow) r.Family = "T")
                         End If
                     End Using
                 End Using
                 'per family so the statement names one table
                 For Each fam As String In New String() {"F", "E", "Q", "T"}
                     Dim ids As New List(Of String)()
-                    For Each row As SilaBranchReconcileRow In ask
+                    For Each row As VelratoBranchReconcileRow In ask
                         If row.Family = fam Then ids.Add(row.RequestId.ToString("D"))
                     Next row
                     ' With 950 ids this sends slices of 400, 400 and 150.
@@ -414,7 +414,7 @@ Public NotInheritable Class SilaBranchReconcile
     End Function
 
     Private Shared Sub Publish(ByVal branchConnectionString As String, ByVal companyConnectionString As String, _
-                               ByVal contract As SilaBranchServerRow, ByVal result As SilaBranchReconcileResult)
+                               ByVal contract As VelratoBranchServerRow, ByVal result As SilaBranchReconcileResult)
         Dim ribbonText As String
         ribbonText = result.Text
         Dim ribbonTip As String
@@ -501,7 +501,7 @@ Public NotInheritable Class SilaBranchReconcile
             _nextMirrorNoteUtc = DateTime.UtcNow.AddMinutes(15)
             Using mirror As New SqlConnection(branchConnectionString)
                 mirror.Open()
-                Dim state As SilaBranchSeedState
+                Dim state As VelratoBranchSeedState
                 state = SilaBranchServerStore.TryReadState(mirror, Nothing)
                 If state IsNot Nothing Then SilaBranchMachineStore.NoteSecondDisk(state.SecondBackupPath)
             End Using

@@ -260,9 +260,9 @@ Public NotInheritable Class SilaBranchReportsService
     Public Shared Function PreviewMigration(ByVal cs As String,
                                             ByVal mappings As IDictionary(Of Long, Long),
                                             ByVal periodFrom As Date?,
-                                            ByVal periodTo As Date?) As SilaBranchMigrationPreview
+                                            ByVal periodTo As Date?) As VelratoBranchMigrationPreview
         Dim safeMap = CleanMappings(mappings)
-        Dim result As New SilaBranchMigrationPreview() With {.ByBranch = NewPreviewTable()}
+        Dim result As New VelratoBranchMigrationPreview() With {.ByBranch = NewPreviewTable()}
         ' With no usable mappings, an empty table is returned without opening a connection.
         If safeMap.Count = 0 Then Return result
 
@@ -311,11 +311,11 @@ Public NotInheritable Class SilaBranchReportsService
                                             ByVal periodFrom As Date?,
                                             ByVal periodTo As Date?,
                                             ByVal userNo As Long,
-                                            Optional ByVal backupFolder As String = "") As SilaBranchMigrationResult
+                                            Optional ByVal backupFolder As String = "") As VelratoBranchMigrationResult
         Dim safeMap = CleanMappings(mappings)
         If safeMap.Count = 0 Then Throw New InvalidOperationException("اربط مركز تكلفة واحدًا على الأقل بفرع.")
 
-        Dim result As New SilaBranchMigrationResult()
+        Dim result As New VelratoBranchMigrationResult()
         ' The backup runs on its own connection before the transaction opens. If it fails, nothing
         ' is changed. If the migration later fails, the backup file stays.
         result.BackupPath = BackupDatabase(cs, backupFolder)

@@ -151,7 +151,7 @@ Public NotInheritable Class SilaBranchReset
     ''' <summary>
     ''' Lists what the reset would remove without removing anything.
     ''' </summary>
-    Public Shared Function Inventory(options As SilaBranchResetOptions) As List(Of SilaBranchResetItem)
+    Public Shared Function Inventory(options As VelratoBranchResetOptions) As List(Of VelratoBranchResetItem)
         ' No step runs here, but Prepare still opens SQL connections to the local instance and the
         ' company, so listing needs the same reachability as a reset.
         Return Prepare(options, Nothing).Steps.Select(Function(s) s.Item).ToList()
@@ -161,7 +161,7 @@ Public NotInheritable Class SilaBranchReset
     ''' Builds the full step list without running anything. Throws ArgumentException when options or
     ''' the company database name is missing.
     ''' </summary>
-    Private Shared Function Prepare(options As SilaBranchResetOptions, log As Action(Of String)) As Context
+    Private Shared Function Prepare(options As VelratoBranchResetOptions, log As Action(Of String)) As Context
         If options Is Nothing OrElse String.IsNullOrWhiteSpace(options.CompanyDatabase) Then
             Throw New ArgumentException("CompanyDatabase")
         End If
@@ -284,7 +284,7 @@ Public NotInheritable Class SilaBranchReset
         Dim machines As New List(Of String)()
         ' With no server name no key is built, so no store folder, tag or note file is listed.
         If Not String.IsNullOrWhiteSpace(ctx.Server) Then
-            machines.Add(SilaOfflineStore.NormalizeLocalServer(ctx.Server))
+            machines.Add(VelratoOfflineStore.NormalizeLocalServer(ctx.Server))
             machines.Add(ctx.Server)
             Dim sep = ctx.Server.IndexOfAny(New Char() {"\"c, ","c})
             Dim instance = If(sep >= 0, ctx.Server.Substring(sep), String.Empty)
@@ -329,7 +329,7 @@ Public NotInheritable Class SilaBranchReset
 
     Private Shared Sub AddStep(ctx As Context, kind As String, title As String, detail As String, run As Func(Of String))
         ctx.Steps.Add(New ResetStep() With {
-            .Item = New SilaBranchResetItem() With {.Kind = kind, .Title = title, .Detail = detail},
+            .Item = New VelratoBranchResetItem() With {.Kind = kind, .Title = title, .Detail = detail},
             .Run = run
         })
     End Sub
@@ -551,7 +551,7 @@ Public NotInheritable Class SilaBranchReset
         Try
             ' The mutex name comes from the full path, so every spelling of the folder maps to the
             ' same lock. The wait is at most 3000 ms.
-            h = SilaOfflineMutexHolder.TryAcquire(SilaOfflineStore.StoreMutexName(IO.Path.GetFullPath(folder)), 3000, True)
+            h = SilaOfflineMutexHolder.TryAcquire(VelratoOfflineStore.StoreMutexName(IO.Path.GetFullPath(folder)), 3000, True)
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             h = Nothing
         End Try
@@ -1013,7 +1013,7 @@ Public NotInheritable Class SilaBranchReset
     ''' as AdminCs and CopyDatabase, are the ones used when the steps run.
     ''' </summary>
     Private NotInheritable Class Context
-        Public Options As SilaBranchResetOptions
+        Public Options As VelratoBranchResetOptions
         Public Database As String = String.Empty
         Public Profile As SilaBranchLocalProfile
         Public Server As String = String.Empty
@@ -1036,7 +1036,7 @@ Public NotInheritable Class SilaBranchReset
     ''' Run returns an empty string on success, otherwise the reason shown with the item.
     ''' </summary>
     Private NotInheritable Class ResetStep
-        Public Item As SilaBranchResetItem
+        Public Item As VelratoBranchResetItem
         Public Run As Func(Of String)
     End Class
 
@@ -1045,8 +1045,8 @@ Public NotInheritable Class SilaBranchReset
     ''' writing one log line per item; a success ends with the
     ''' "SILA_BRANCH_RESET_DONE <n> items" line.
     ''' </summary>
-    Public Shared Function Apply(options As SilaBranchResetOptions, Optional log As Action(Of String) = Nothing) As SilaBranchResetResult
-        Dim result As New SilaBranchResetResult()
+    Public Shared Function Apply(options As VelratoBranchResetOptions, Optional log As Action(Of String) = Nothing) As VelratoBranchResetResult
+        Dim result As New VelratoBranchResetResult()
         Dim ctx As Context = Nothing
         Try
             ctx = Prepare(options, log)

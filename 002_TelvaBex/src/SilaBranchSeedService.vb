@@ -516,15 +516,15 @@ Public NotInheritable Class SilaBranchSeedService
     ''' process and of the program's own service processes on this computer are not counted.
     ''' </summary>
     Public Shared Function ReadOpenSessions(ByVal serverConnectionString As String, _
-            ByVal database As String, Optional ByVal selfProcessId As Integer = 0) As SilaBranchSessions
+            ByVal database As String, Optional ByVal selfProcessId As Integer = 0) As VelratoBranchSessions
         Using connection = New SqlConnection(MasterConnection(serverConnectionString))
             connection.Open()
             Return ReadOpenSessions(connection, database, selfProcessId)
         End Using
     End Function
 
-    Private Shared Function ReadOpenSessions(ByVal connection As SqlConnection, ByVal database As String, ByVal selfProcessId As Integer) As SilaBranchSessions
-        Dim sessions = New SilaBranchSessions()
+    Private Shared Function ReadOpenSessions(ByVal connection As SqlConnection, ByVal database As String, ByVal selfProcessId As Integer) As VelratoBranchSessions
+        Dim sessions = New VelratoBranchSessions()
         ' 0 means the current process.
         Dim self = If(selfProcessId = 0, Process.GetCurrentProcess().Id, selfProcessId)
 
@@ -584,15 +584,15 @@ Public NotInheritable Class SilaBranchSeedService
         Return ids
     End Function
 
-    Public Shared Function ReadRefreshSafety(ByVal branchConnectionString As String) As SilaBranchRefreshSafety
+    Public Shared Function ReadRefreshSafety(ByVal branchConnectionString As String) As VelratoBranchRefreshSafety
         Dim gate = SilaBranchServerHooks.OutboxGate
-        Dim verdict As SilaBranchRefreshSafety
+        Dim verdict As VelratoBranchRefreshSafety
         If gate IsNot Nothing Then
             verdict = gate.IsSafeToRefresh(branchConnectionString)
             ' A gate that returns no verdict counts as unsafe, with one pending document.
-            If verdict Is Nothing Then verdict = New SilaBranchRefreshSafety() With {.Safe = False, .PendingCount = 1}
+            If verdict Is Nothing Then verdict = New VelratoBranchRefreshSafety() With {.Safe = False, .PendingCount = 1}
         Else
-            verdict = New SilaBranchRefreshSafety()
+            verdict = New VelratoBranchRefreshSafety()
             Using connection = New SqlConnection(branchConnectionString)
                 connection.Open()
                 Dim row = SilaBranchServerStore.TryRead(connection, Nothing)
@@ -784,7 +784,7 @@ Public NotInheritable Class SilaBranchSeedService
         End Try
     End Sub
 
-    Public Shared Function ReadCompanyLink(ByVal branchConnectionString As String) As SilaBranchSeedLink
+    Public Shared Function ReadCompanyLink(ByVal branchConnectionString As String) As VelratoBranchSeedLink
         Using connection = New SqlConnection(branchConnectionString)
             connection.Open()
             Return SilaBranchServerStore.TryReadLink(connection)
@@ -1105,7 +1105,7 @@ Public NotInheritable Class SilaBranchSeedService
                 ' branch database already seeded or as a foreign one. If its branch row cannot be
                 ' read, it counts as foreign.
                 If Scalar(m, "SELECT DB_ID(@d)", "@d", target) IsNot Nothing Then
-                    Dim alreadyBranch As SilaBranchServerRow = Nothing
+                    Dim alreadyBranch As VelratoBranchServerRow = Nothing
                     Try
                         Using db = New SqlConnection(DatabaseConnection(o.ServerConnectionString, target))
                             db.Open()
@@ -1186,8 +1186,8 @@ Public NotInheritable Class SilaBranchSeedService
     ''' sets simple recovery and opens the database for all users.
     ''' </summary>
     Private Shared Function FinishBranchDatabase(ByVal m As SqlConnection, ByVal o As SilaBranchSeedOptions, _
-            ByVal target As String, ByVal info As SilaBranchBackupInfo, ByVal previous As SilaBranchServerRow, _
-            ByVal previousState As SilaBranchSeedState, ByVal rollbackPath As String, _
+            ByVal target As String, ByVal info As SilaBranchBackupInfo, ByVal previous As VelratoBranchServerRow, _
+            ByVal previousState As VelratoBranchSeedState, ByVal rollbackPath As String, _
             Optional ByVal offlineRows As List(Of SilaBranchNumbering.OfflineNumberRow) = Nothing) As SilaBranchSeedResult
         ' A refusal returned from here leaves the database RESTRICTED_USER. The caller then drops
         ' it (seed) or restores the rollback backup (refresh).
@@ -1242,10 +1242,10 @@ Public NotInheritable Class SilaBranchSeedService
             Dim finished = Date.SpecifyKind(info.FinishedLocal.AddMinutes(-ticket.UtcOffsetMinutes), DateTimeKind.Utc)
             ' The row is written as "refreshing" and becomes "active" only after logins, guards
             ' and CHECKDB have passed.
-            Dim row = New SilaBranchServerRow() With {.BranchID = ticket.BranchID, .BranchName = ticket.BranchName, _
+            Dim row = New VelratoBranchServerRow() With {.BranchID = ticket.BranchID, .BranchName = ticket.BranchName, _
                 .CompanyBusinessId = BusinessText(ticket), .SeedBackupFinishedUtc = finished, _
                 .State = "refreshing", .ProgramVersion = SilaBranchServerStore.Cut(companySchema, 40)}
-            Dim state = New SilaBranchSeedState() With {.SeedId = ticket.SeedId, _
+            Dim state = New VelratoBranchSeedState() With {.SeedId = ticket.SeedId, _
                 .SeedBackupFile = SilaBranchServerStore.Cut(IO.Path.GetFileName(o.BackupPath), 400), _
                 .RollbackBackupPath = If(rollbackPath, String.Empty), .SeedProgramVersion = SilaBranchServerStore.Cut(o.ProgramVersion, 40), _
                 .RegistryDatabase = If(o.RegistryDatabase, String.Empty), _
@@ -1461,7 +1461,7 @@ Public NotInheritable Class SilaBranchSeedService
     End Function
 
     ''' <summary>Looks for the branch database among the databases on the server.</summary>
-    Public Shared Function FindBranchDatabase(ByVal serverConnectionString As String, ByRef database As String, Optional ByVal onlyDatabase As String = "") As SilaBranchServerRow
+    Public Shared Function FindBranchDatabase(ByVal serverConnectionString As String, ByRef database As String, Optional ByVal onlyDatabase As String = "") As VelratoBranchServerRow
         database = String.Empty
         Using m = New SqlConnection(MasterConnection(serverConnectionString))
             m.Open()
@@ -1503,7 +1503,7 @@ Public NotInheritable Class SilaBranchSeedService
         Try
             Using m = New SqlConnection(MasterConnection(serverConnectionString))
                 m.Open()
-                Dim row As SilaBranchServerRow = Nothing
+                Dim row As VelratoBranchServerRow = Nothing
                 Dim rulesRefusal = CheckRules(m, serverConnectionString, database, selfProcessId, row)
                 If rulesRefusal IsNot Nothing Then Return Stamp(rulesRefusal, watch, database)
                 Return Stamp(New SilaBranchSeedResult() With {.Ok = True, .Code = SilaBranchSeedCode.Ok, _
@@ -1520,7 +1520,7 @@ Public NotInheritable Class SilaBranchSeedService
     ''' running (this is last so the operator is asked once, not twice).
     ''' </summary>
     Private Shared Function CheckRules(ByVal m As SqlConnection, ByVal serverConnectionString As String, _
-            ByVal database As String, ByVal selfProcessId As Integer, ByRef row As SilaBranchServerRow) As SilaBranchSeedResult
+            ByVal database As String, ByVal selfProcessId As Integer, ByRef row As VelratoBranchServerRow) As SilaBranchSeedResult
         ' An empty name or a missing database counts as not a branch.
         If String.IsNullOrWhiteSpace(database) OrElse Scalar(m, "SELECT DB_ID(@d)", "@d", database) Is Nothing Then
             Return Refusal(SilaBranchSeedCode.NotBranchDatabase, NotBranchText)
@@ -1561,7 +1561,7 @@ Public NotInheritable Class SilaBranchSeedService
     ''' not from a newer program version. The provisional database is always dropped again.
     ''' </summary>
     Private Shared Function InspectIncoming(ByVal m As SqlConnection, ByVal o As SilaBranchSeedOptions, ByVal target As String, _
-            ByVal info As SilaBranchBackupInfo, ByVal row As SilaBranchServerRow, ByVal timings As List(Of String)) As SilaBranchSeedResult
+            ByVal info As SilaBranchBackupInfo, ByVal row As VelratoBranchServerRow, ByVal timings As List(Of String)) As SilaBranchSeedResult
         Dim incoming = target & IncomingSuffix
         Dim phase = Stopwatch.StartNew()
         ' A provisional copy left by an earlier interrupted run is dropped first, so the restore
@@ -1616,7 +1616,7 @@ Public NotInheritable Class SilaBranchSeedService
 
     Private Shared Function IncomingIsOtherCompany(ByVal incomingDb As SqlConnection, _
             ByVal existingConnectionString As String, ByVal ticket As SilaBranchSeedTicket, _
-            ByVal row As SilaBranchServerRow) As Boolean
+            ByVal row As VelratoBranchServerRow) As Boolean
         Dim incomingBusiness As Guid? = Nothing
         Dim existingBusiness As Guid? = Nothing
         Dim marksPresent As Boolean
@@ -1749,10 +1749,10 @@ Public NotInheritable Class SilaBranchSeedService
                 target = If(String.IsNullOrWhiteSpace(o.TargetDatabase), info.DatabaseName, o.TargetDatabase.Trim())
                 Dim branchConnection = DatabaseConnection(o.ServerConnectionString, target)
 
-                Dim row As SilaBranchServerRow = Nothing
+                Dim row As VelratoBranchServerRow = Nothing
                 Dim rulesRefusal = CheckRules(m, o.ServerConnectionString, target, o.SelfProcessId, row)
                 If rulesRefusal IsNot Nothing Then Return Stamp(rulesRefusal, watch, target)
-                Dim previousState As SilaBranchSeedState
+                Dim previousState As VelratoBranchSeedState
                 Using db = New SqlConnection(branchConnection)
                     db.Open()
                     ' The previous seed state is read before the restore overwrites it. It holds

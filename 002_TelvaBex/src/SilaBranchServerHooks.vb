@@ -195,7 +195,7 @@ Public NotInheritable Class SilaBranchSeedResult
     Public Property Message As String
     Public Property Detail As String
     Public Property Database As String
-    Public Property Row As SilaBranchServerRow
+    Public Property Row As VelratoBranchServerRow
     Public Property PendingCount As Long
     Public ReadOnly Property OpenHosts As List(Of String)
     Public Property RollbackBackupPath As String

@@ -402,7 +402,7 @@ Public NotInheritable Class SilaBranchSession
             ' These caches are cleared after Apply so permissions and cached data are reloaded for
             ' the new branch.
             SilaPermissionEvaluator.Invalidate()
-            SilaSessionContext.Refresh(0)
+            VelratoSessionContext.Refresh(0)
             SilaReadOnlyDataLoader.ClearSessionCache()
             TelvaBexModule.SetUserHistory(0, 0, "تبديل الفرع", "تبديل فرع الجلسة من [ " & oldName & " ] إلى [ " & TelvaBexModule.CurrentBranchName & " ] عند الساعة: " & Now & " ")
         End Using

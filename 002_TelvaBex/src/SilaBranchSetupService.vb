@@ -20,7 +20,7 @@ Public NotInheritable Class SilaBranchSetupService
         ' gives "B7".
         Dim b = (If(branchNo, "")).Trim()
         If b.Length > 0 AndAlso b.Length <= 8 AndAlso
-           SilaDocumentNumbering.ValidatePrefix(b) = "" AndAlso Not b.Contains("-") Then Return b
+           VelratoDocumentNumbering.ValidatePrefix(b) = "" AndAlso Not b.Contains("-") Then Return b
         Return "B" & branchId.ToString(CultureInfo.InvariantCulture)
     End Function
 
@@ -112,7 +112,7 @@ Public NotInheritable Class SilaBranchSetupService
                     .CategoryIds = categoryIds,
                     .SourceName = Convert.ToString(Scalar(cn, Nothing, "SELECT SheetName FROM dbo.TblSheet WHERE SheetID=@s", "@s", sourceSheetId), CultureInfo.InvariantCulture),
                     .Name = UniqueBookName(cn, SilaBookService.NameWithBranch(typeName, plan.BranchName), proposedNames),
-                    .Prefix = If(SilaDocumentNumbering.SupportsPrefix(documentType), SilaDocumentNumbering.SuggestPrefix(documentType, prefix, 1), ""),
+                    .Prefix = If(VelratoDocumentNumbering.SupportsPrefix(documentType), VelratoDocumentNumbering.SuggestPrefix(documentType, prefix, 1), ""),
                     .State = If(hasBranchBook, "للفرع دفتر من هذا النوع", "سيُنشأ")}
                 plan.Books.Add(item)
                 proposedNames.Add(item.Name)
@@ -252,8 +252,8 @@ Public NotInheritable Class SilaBranchSetupService
                     Dim clone As SilaBookService.CloneResult
                     ' The prefix is checked again here because it can be edited after Propose.
                     ' Numbering then starts at 1 with padding 5.
-                    If prefix <> "" AndAlso SilaDocumentNumbering.SupportsPrefix(b.DocumentType) Then
-                        Dim prefixError = SilaDocumentNumbering.ValidatePrefix(prefix)
+                    If prefix <> "" AndAlso VelratoDocumentNumbering.SupportsPrefix(b.DocumentType) Then
+                        Dim prefixError = VelratoDocumentNumbering.ValidatePrefix(prefix)
                         If prefixError <> "" Then Throw New InvalidOperationException(b.Name & ": " & prefixError)
                         [overrides]("NumberPrefix") = prefix
                         [overrides]("NumberPadding") = 5

@@ -29,7 +29,7 @@ Friend NotInheritable Class SilaBranchStartupIdentity
         }
         ' The NUL character separates the connection string from the registry key, so two
         ' different pairs cannot join into the same hashed text.
-        captured.SelectionDigest = SilaGroupedPaths.Hash(connection & ChrW(0) & identity.RegistryKey)
+        captured.SelectionDigest = VelratoGroupedPaths.Hash(connection & ChrW(0) & identity.RegistryKey)
         If SilaCloudRuntime.IsOnlineBinding AndAlso SilaCloudRuntime.IsReady Then
             Dim mapped = SilaCloudRuntime.Profile.Companies.FirstOrDefault(
                 Function(c) String.Equals(c.DatabaseName, company, StringComparison.OrdinalIgnoreCase))
@@ -67,7 +67,7 @@ Friend NotInheritable Class SilaBranchStartupIdentity
 
     Friend Shared Function Resolve(profile As SilaBranchLocalProfile,
                                    configuration As String, key As String,
-                                   Optional service As Boolean = False) As SilaCompanyStartupIdentity
+                                   Optional service As Boolean = False) As VelratoCompanyStartupIdentity
         If profile Is Nothing OrElse profile.RememberedIdentity Is Nothing Then Return Nothing
         Dim captured = profile.RememberedIdentity
         If SilaCloudRuntime.IsOnlineBinding AndAlso Not service Then
@@ -193,10 +193,10 @@ Friend NotInheritable Class SilaBranchStartupIdentity
     Friend Shared Function RegistryScope(configuration As String) As String
         Dim builder As New SqlClient.SqlConnectionStringBuilder(configuration)
         If String.IsNullOrWhiteSpace(builder.DataSource) OrElse String.IsNullOrWhiteSpace(builder.InitialCatalog) Then Return String.Empty
-        Return SilaGroupedPaths.Hash(builder.DataSource.Trim.ToUpperInvariant & ChrW(0) & builder.InitialCatalog.Trim.ToUpperInvariant)
+        Return VelratoGroupedPaths.Hash(builder.DataSource.Trim.ToUpperInvariant & ChrW(0) & builder.InitialCatalog.Trim.ToUpperInvariant)
     End Function
 
-    Friend Shared Function Decode(profile As SilaBranchLocalProfile, configuration As String, registryKey As String, Optional verifiedScope As String = Nothing) As SilaCompanyStartupIdentity
+    Friend Shared Function Decode(profile As SilaBranchLocalProfile, configuration As String, registryKey As String, Optional verifiedScope As String = Nothing) As VelratoCompanyStartupIdentity
         ' The key must name the profile's own company database, ignoring case.
         If profile Is Nothing OrElse Not String.Equals(profile.CompanyDatabase, registryKey, StringComparison.OrdinalIgnoreCase) Then Return Nothing
         Dim captured = profile.RememberedIdentity
@@ -204,7 +204,7 @@ Friend NotInheritable Class SilaBranchStartupIdentity
         Dim scope = If(verifiedScope, If(String.IsNullOrEmpty(configuration), String.Empty, RegistryScope(configuration)))
         If String.IsNullOrEmpty(scope) OrElse Not String.Equals(captured.RegistryServerKey, scope, StringComparison.Ordinal) Then Return Nothing
         Dim status = CType(captured.IdentityStatus, SilaCompanyStartupIdentityStatus)
-        Dim identity As SilaCompanyBusinessIdentity = Nothing
+        Dim identity As VelratoCompanyBusinessIdentity = Nothing
         Select Case status
             Case SilaCompanyStartupIdentityStatus.LegacyBinding,
                  SilaCompanyStartupIdentityStatus.NoBusinessWrites
@@ -218,16 +218,16 @@ Friend NotInheritable Class SilaBranchStartupIdentity
                 If captured.BusinessId = Guid.Empty OrElse captured.AssociationId = Guid.Empty OrElse
                    (captured.GroupedRequired AndAlso captured.AssociatedFromBusinessId Is Nothing) OrElse
                    (captured.AssociatedFromBusinessId IsNot Nothing AndAlso captured.AssociatedFromBusinessId.Value = Guid.Empty) Then Return Nothing
-                identity = New SilaCompanyBusinessIdentity(registryKey, captured.BusinessId,
+                identity = New VelratoCompanyBusinessIdentity(registryKey, captured.BusinessId,
                     captured.AssociationId, captured.GroupedRequired, captured.AssociatedFromBusinessId)
             ' Unknown status codes are rejected rather than guessed.
             Case Else
                 Return Nothing
         End Select
-        Return New SilaCompanyStartupIdentity(registryKey, status, identity)
+        Return New VelratoCompanyStartupIdentity(registryKey, status, identity)
     End Function
 
-    Friend Shared Async Function ReadOnlineAsync(configuration As String, company As String) As Task(Of SilaCompanyStartupIdentity)
+    Friend Shared Async Function ReadOnlineAsync(configuration As String, company As String) As Task(Of VelratoCompanyStartupIdentity)
         ' The connect timeout of 8 seconds sits inside the overall wait of 12 seconds.
         Dim connection As New SqlClient.SqlConnectionStringBuilder(configuration) With {.ConnectTimeout = 8}
         Dim pending = Task.Run(Function() SilaCompanyBusinessRegistry.CaptureForStartup(connection.ConnectionString, company))

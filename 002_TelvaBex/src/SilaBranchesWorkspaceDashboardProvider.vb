@@ -7,7 +7,7 @@ Imports System.Threading.Tasks
 ''' الربح والرسم البياني وأكبر فرع تظهر فقط لمن يملك صلاحية رؤية المبالغ؛ غيره يرى المستندات والمطابقة فقط.
 ''' </summary>
 Public NotInheritable Class SilaBranchesWorkspaceDashboardProvider
-    Inherits SilaWorkspaceModuleDashboardProviderBase
+    Inherits VelratoWorkspaceModuleDashboardProviderBase
     Implements ISilaWorkspacePagedModuleDashboardProvider
 
     Public Const DimensionProfit As String = "Profit"
@@ -53,7 +53,7 @@ Public NotInheritable Class SilaBranchesWorkspaceDashboardProvider
     ''' When context is Nothing, amounts are treated as allowed and the period defaults to the
     ''' current month (see GetDataAsync).
     ''' </summary>
-    Public Overrides Async Function LoadAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
+    Public Overrides Async Function LoadAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
         Dim amountsAllowed As Boolean = context Is Nothing OrElse context.CanViewAmounts
         Dim dimension As String = ResolveDimension(context, amountsAllowed)
         ' The feature check runs before the session check. A company with no branches gets the
@@ -80,7 +80,7 @@ Public NotInheritable Class SilaBranchesWorkspaceDashboardProvider
         }
         snapshot.AlertsTitle = "تنبيهات الفروع"
         snapshot.DetailTitle = "مقارنة الفروع في الفترة"
-        snapshot.ChartKind = SilaWorkspaceModuleChartKind.Bar
+        snapshot.ChartKind = VelratoWorkspaceModuleChartKind.Bar
         snapshot.EmptyMessage = "لا توجد فروع مطابقة."
         ' Titles and columns are set before loading, so the error snapshot returned below still
         ' renders an empty but labelled layout.
@@ -99,8 +99,8 @@ Public NotInheritable Class SilaBranchesWorkspaceDashboardProvider
 
         Dim currentRows As List(Of DataRow) = data.Current.Rows.Cast(Of DataRow)().ToList()
         Dim previousRows As List(Of DataRow) = data.Previous.Rows.Cast(Of DataRow)().ToList()
-        Dim amountsVisibility As SilaWorkspaceMetricAvailability =
-            If(amountsAllowed, SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.Hidden)
+        Dim amountsVisibility As VelratoWorkspaceMetricAvailability =
+            If(amountsAllowed, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.Hidden)
 
         Dim visibleBranches As Integer = data.Setup.Rows.Cast(Of DataRow)().Count(Function(row) Number(row, "HideBranch") = 0D)
         ' The 0.0005 threshold also appears in MatchesDrilldown and BuildAlerts. All three must
@@ -114,13 +114,13 @@ Public NotInheritable Class SilaBranchesWorkspaceDashboardProvider
 
         Dim totalNetRevenue As Decimal = currentRows.Sum(Function(row) Number(row, "NetRevenue"))
         Dim totalNetProfit As Decimal = currentRows.Sum(Function(row) Number(row, "NetProfit"))
-        AddMetric(snapshot, "الفروع", visibleBranches, SilaWorkspaceMetricKind.Count, "BranchCount", False, SilaWorkspaceMetricAvailability.Available,
+        AddMetric(snapshot, "الفروع", visibleBranches, VelratoWorkspaceMetricKind.Count, "BranchCount", False, VelratoWorkspaceMetricAvailability.Available,
             "", "", "CurrentState", "COUNT(TblBranch) WHERE Del=0 AND HideBranch=0 within allowed branches",
             "Branch", "")
-        AddMetric(snapshot, "صافي الإيرادات", totalNetRevenue, SilaWorkspaceMetricKind.Amount, "NetRevenue", True, amountsVisibility,
+        AddMetric(snapshot, "صافي الإيرادات", totalNetRevenue, VelratoWorkspaceMetricKind.Amount, "NetRevenue", True, amountsVisibility,
             "", "", "CurrentPeriod", "SilaBranchReportsService.CompareBranches NetRevenue, inter-branch excluded",
             "Branch", "")
-        AddMetric(snapshot, "صافي الربح", totalNetProfit, SilaWorkspaceMetricKind.Amount, "NetProfit", True, amountsVisibility,
+        AddMetric(snapshot, "صافي الربح", totalNetProfit, VelratoWorkspaceMetricKind.Amount, "NetProfit", True, amountsVisibility,
             "", "", "CurrentPeriod", "SilaBranchReportsService.CompareBranches NetProfit, inter-branch excluded",
             "Branch", "")
         ' Branches with zero revenue and zero profit are excluded, so an idle branch cannot win
@@ -131,18 +131,18 @@ Public NotInheritable Class SilaBranchesWorkspaceDashboardProvider
             .FirstOrDefault()
         AddMetric(snapshot, "الفرع الأعلى ربحًا",
                   If(topBranch Is Nothing, 0D, Number(topBranch, "NetProfit")),
-                  SilaWorkspaceMetricKind.Amount, "TopBranch", True,
-                  If(amountsAllowed AndAlso topBranch IsNot Nothing, SilaWorkspaceMetricAvailability.Available,
-                      If(amountsAllowed, SilaWorkspaceMetricAvailability.NoData, SilaWorkspaceMetricAvailability.Hidden)),
+                  VelratoWorkspaceMetricKind.Amount, "TopBranch", True,
+                  If(amountsAllowed AndAlso topBranch IsNot Nothing, VelratoWorkspaceMetricAvailability.Available,
+                      If(amountsAllowed, VelratoWorkspaceMetricAvailability.NoData, VelratoWorkspaceMetricAvailability.Hidden)),
                   If(topBranch Is Nothing, String.Empty, "BranchID"),
                   If(topBranch Is Nothing, String.Empty, Convert.ToString(topBranch("BranchID"), System.Globalization.CultureInfo.InvariantCulture)),
                   "CurrentPeriod", "MAX(CompareBranches.NetProfit)", "Branch",
                   If(topBranch Is Nothing, String.Empty, Convert.ToString(topBranch("BranchName"), System.Globalization.CultureInfo.CurrentCulture)))
-        AddMetric(snapshot, "حركات بين الفروع", interBranchDocs, SilaWorkspaceMetricKind.Count, "InterBranchDocs", False, SilaWorkspaceMetricAvailability.Available,
+        AddMetric(snapshot, "حركات بين الفروع", interBranchDocs, VelratoWorkspaceMetricKind.Count, "InterBranchDocs", False, VelratoWorkspaceMetricAvailability.Available,
             "BranchFlag", "InterBranch",
             "CurrentPeriod", "Invoices and receipts whose account is a branch current account (TblBranch.InterBranchTreeID)",
             "Document", "")
-        AddMetric(snapshot, "فروق مطابقة الجاري", mismatchRows.Count, SilaWorkspaceMetricKind.Count, "ReconcileDifferences", False, SilaWorkspaceMetricAvailability.Available,
+        AddMetric(snapshot, "فروق مطابقة الجاري", mismatchRows.Count, VelratoWorkspaceMetricKind.Count, "ReconcileDifferences", False, VelratoWorkspaceMetricAvailability.Available,
             "BranchFlag", "Unmatched",
             "AsOfPeriodEnd", "SilaBranchReportsService.ReconcileInterBranch pairs with a difference",
             "BranchPair", "")
@@ -277,7 +277,7 @@ Public NotInheritable Class SilaBranchesWorkspaceDashboardProvider
     ''' unknown key falls back to Profit. The canonical constant is returned so later "="
     ''' comparisons match regardless of the case that was passed in.
     ''' </summary>
-    Private Shared Function ResolveDimension(context As SilaWorkspaceModuleDashboardContext, amountsAllowed As Boolean) As String
+    Private Shared Function ResolveDimension(context As VelratoWorkspaceModuleDashboardContext, amountsAllowed As Boolean) As String
         Dim dimension As String = If(context?.AnalysisDimensionKey, String.Empty).Trim()
         If Not amountsAllowed Then
             Return DimensionDocuments
@@ -406,7 +406,7 @@ Public NotInheritable Class SilaBranchesWorkspaceDashboardProvider
     End Function
 
     Private Shared Function MatchesDrilldown(row As DataRow,
-                                             context As SilaWorkspaceModuleDashboardContext,
+                                             context As VelratoWorkspaceModuleDashboardContext,
                                              dimension As String,
                                              data As BranchDashboardData) As Boolean
         ' An unknown key, or an unknown BranchFlag value, does not filter anything.
@@ -537,7 +537,7 @@ Public NotInheritable Class SilaBranchesWorkspaceDashboardProvider
     Private Shared Sub ApplyComparison(snapshot As SilaWorkspaceModuleDashboardSnapshot,
                                        metricKey As String,
                                        previousValue As Decimal)
-        Dim metric As SilaWorkspaceMetric =
+        Dim metric As VelratoWorkspaceMetric =
             snapshot.Metrics.FirstOrDefault(Function(candidate) String.Equals(candidate.Key, metricKey, StringComparison.OrdinalIgnoreCase))
         If metric Is Nothing OrElse Not metric.IsVisible Then Return
         ' The change is measured against the absolute previous value, so a change from -100 to -50
@@ -566,14 +566,14 @@ Public NotInheritable Class SilaBranchesWorkspaceDashboardProvider
         }
     End Function
 
-    Public Async Function LoadMovementPageAsync(context As SilaWorkspaceModuleDashboardContext,
+    Public Async Function LoadMovementPageAsync(context As VelratoWorkspaceModuleDashboardContext,
                                                 cancellationToken As CancellationToken) _
-        As Task(Of SilaWorkspaceMovementPage) Implements ISilaWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
+        As Task(Of VelratoWorkspaceMovementPage) Implements ISilaWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
         Dim amountsAllowed As Boolean = context Is Nothing OrElse context.CanViewAmounts
         Dim dimension As String = ResolveDimension(context, amountsAllowed)
         ' PageIndex is 1-based and clamped to at least 1. The page size defaults to 100 without a
         ' context.
-        Dim page As New SilaWorkspaceMovementPage With {
+        Dim page As New VelratoWorkspaceMovementPage With {
             .PageIndex = Math.Max(1, If(context Is Nothing, 1, context.PageIndex)),
             .PageSize = Math.Max(1, If(context Is Nothing, 100, context.PageSize))
         }
@@ -613,7 +613,7 @@ Public NotInheritable Class SilaBranchesWorkspaceDashboardProvider
         Return page
     End Function
 
-    Private Async Function GetDataAsync(context As SilaWorkspaceModuleDashboardContext,
+    Private Async Function GetDataAsync(context As VelratoWorkspaceModuleDashboardContext,
                                         cancellationToken As CancellationToken) As Task(Of BranchDashboardData)
         Dim currentFrom As Date = If(context IsNot Nothing, context.FromDate.Date, New Date(Today.Year, Today.Month, 1))
         Dim currentTo As Date = If(context IsNot Nothing, context.ToDate.Date, Today)

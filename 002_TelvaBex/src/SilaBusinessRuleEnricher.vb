@@ -53,7 +53,7 @@ Public NotInheritable Class SilaBusinessRuleEnricher
         End If
         Dim requiredTypes As List(Of String) = SilaBusinessRules.GetRequiredEntityTypes(plan)
         For Each entityType As String In requiredTypes
-            Dim entityRef As SilaEntityRef = Nothing
+            Dim entityRef As VelratoEntityRef = Nothing
             If plan.Entities IsNot Nothing Then entityRef = plan.Entities.GetRef(entityType)
             ' Asks when the ref is missing, has no Id, has an Id of zero or less, or is not
             ' Resolved. For example, Id 0 with Resolved True still asks.
@@ -82,11 +82,11 @@ Public NotInheritable Class SilaBusinessRuleEnricher
     ''' </summary>
     Private Shared Sub EnsureFilter(plan As SilaQueryPlan, fieldName As String, operatorValue As String, value As String)
         If plan Is Nothing Then Return
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
-        For Each item As SilaPlanFilter In plan.Filters
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
+        For Each item As VelratoPlanFilter In plan.Filters
             If item IsNot Nothing AndAlso String.Equals(item.Field, fieldName, StringComparison.OrdinalIgnoreCase) Then Return
         Next
-        plan.Filters.Add(New SilaPlanFilter() With {
+        plan.Filters.Add(New VelratoPlanFilter() With {
                          .Field = fieldName,
                          .Operator = operatorValue,
                          .Value = value
@@ -101,7 +101,7 @@ Public NotInheritable Class SilaBusinessRuleEnricher
         Next
     End Sub
 
-    Private Shared Sub ClearEntityIfUnresolved(entityRef As SilaEntityRef)
+    Private Shared Sub ClearEntityIfUnresolved(entityRef As VelratoEntityRef)
         ' Resolved refs are left untouched. Only unresolved ones are blanked.
         If entityRef Is Nothing OrElse entityRef.Resolved Then Return
         entityRef.Text = ""
@@ -110,7 +110,7 @@ Public NotInheritable Class SilaBusinessRuleEnricher
         entityRef.Id = Nothing
         entityRef.MatchMode = ""
     End Sub
-    Private Shared Sub EnsureResolvedEntityNotPending(plan As SilaQueryPlan, entityType As String, entityRef As SilaEntityRef)
+    Private Shared Sub EnsureResolvedEntityNotPending(plan As SilaQueryPlan, entityType As String, entityRef As VelratoEntityRef)
         If plan Is Nothing OrElse entityRef Is Nothing Then Return
         If Not entityRef.Resolved Then
             Return

@@ -1195,8 +1195,8 @@ Public NotInheritable Class SilaBusinessRules
         items.Add(clean)
     End Sub
 
-    Public Shared Function DetectItemNumericFilters(ByVal userText As String) As List(Of SilaPlanFilter)
-        Dim result As New List(Of SilaPlanFilter)()
+    Public Shared Function DetectItemNumericFilters(ByVal userText As String) As List(Of VelratoPlanFilter)
+        Dim result As New List(Of VelratoPlanFilter)()
         Dim normalized = SilaCanonicalTerms.NormalizeArabic(userText).ToLowerInvariant()
         If normalized = "" Then Return result
 
@@ -1212,7 +1212,7 @@ Public NotInheritable Class SilaBusinessRules
                     tail = Regex.Replace(tail, "^(هو|هي|يساوي|تساوي|من|عن|بين)\b", "").Trim()
                     Dim operatorValue As String = "", value As String = "", valueTo As String = ""
                     If TryParseArabicComparisonTail(tail, operatorValue, value, valueTo) Then
-                        result.Add(New SilaPlanFilter() With {.Field = entry.Key, .[Operator] = operatorValue, .Value = value, .ValueTo = valueTo})
+                        result.Add(New VelratoPlanFilter() With {.Field = entry.Key, .[Operator] = operatorValue, .Value = value, .ValueTo = valueTo})
                         Exit For
                     End If
                     index = foundIndex + normalizedAlias.Length
@@ -1223,8 +1223,8 @@ Public NotInheritable Class SilaBusinessRules
         Return result
     End Function
 
-    Public Shared Function DetectAccountNumericFilters(ByVal userText As String) As List(Of SilaPlanFilter)
-        Dim result As New List(Of SilaPlanFilter)()
+    Public Shared Function DetectAccountNumericFilters(ByVal userText As String) As List(Of VelratoPlanFilter)
+        Dim result As New List(Of VelratoPlanFilter)()
         Dim normalized = SilaCanonicalTerms.NormalizeArabic(userText).ToLowerInvariant()
         If normalized = "" Then Return result
 
@@ -1240,7 +1240,7 @@ Public NotInheritable Class SilaBusinessRules
                     tail = Regex.Replace(tail, "^(هو|هي|يساوي|تساوي|من|عن|بين)\b", "").Trim()
                     Dim operatorValue As String = "", value As String = "", valueTo As String = ""
                     If TryParseArabicComparisonTail(tail, operatorValue, value, valueTo) Then
-                        result.Add(New SilaPlanFilter() With {.Field = entry.Key, .[Operator] = operatorValue, .Value = value, .ValueTo = valueTo})
+                        result.Add(New VelratoPlanFilter() With {.Field = entry.Key, .[Operator] = operatorValue, .Value = value, .ValueTo = valueTo})
                         Exit For
                     End If
                     index = foundIndex + normalizedAlias.Length
@@ -1521,7 +1521,7 @@ Public NotInheritable Class SilaBusinessRules
         Return False
     End Function
 
-    Private Shared Function HasEntityCandidate(ByVal entityRef As SilaEntityRef) As Boolean
+    Private Shared Function HasEntityCandidate(ByVal entityRef As VelratoEntityRef) As Boolean
         Return entityRef IsNot Nothing AndAlso entityRef.HasUserValue()
     End Function
 

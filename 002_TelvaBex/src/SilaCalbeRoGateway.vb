@@ -388,7 +388,7 @@ Friend NotInheritable Class SilaCalbeRoGateway
         Await operation().ConfigureAwait(False)
     End Function
 
-    Public Async Function CreateSessionAsync(request As SilaWhatsAppSessionCreateRequest, cancellationToken As CancellationToken) As Task(Of SilaMicroVisionSessionRecord) Implements ISilaCalbeRoGateway.CreateSessionAsync
+    Public Async Function CreateSessionAsync(request As VelratoWhatsAppSessionCreateRequest, cancellationToken As CancellationToken) As Task(Of SilaMicroVisionSessionRecord) Implements ISilaCalbeRoGateway.CreateSessionAsync
         Dim options = New MVWhatsAppSessionOptions With {
             .Name = request.Name,
             .PhoneNumber = request.PhoneNumber,

@@ -49,14 +49,14 @@ Public NotInheritable Class SilaCalbeRoProvider
     ''' different ids matching the same key throw WA_SESSION_CREDENTIAL_AMBIGUOUS instead of picking
     ''' one. Repeated entries with the same id are tolerated. Returns Nothing when nothing matches.
     ''' </summary>
-    Friend Function ResolveExistingSessionAsync(reference As SilaWhatsAppSessionReference,
-                                                cancellationToken As System.Threading.CancellationToken) As System.Threading.Tasks.Task(Of SilaWhatsAppRemoteSessionSummary) _
+    Friend Function ResolveExistingSessionAsync(reference As VelratoWhatsAppSessionReference,
+                                                cancellationToken As System.Threading.CancellationToken) As System.Threading.Tasks.Task(Of VelratoWhatsAppRemoteSessionSummary) _
         Implements ISilaWhatsAppSessionAdoptionProvider.ResolveExistingSessionAsync
         If reference Is Nothing Then
             Throw New ArgumentNullException(NameOf(reference))
         End If
 
-        Return ExecuteProviderAsync(Async Function() As Task(Of SilaWhatsAppRemoteSessionSummary)
+        Return ExecuteProviderAsync(Async Function() As Task(Of VelratoWhatsAppRemoteSessionSummary)
                                         Dim sessions = Await _gateway.ListSessionsAsync(cancellationToken).ConfigureAwait(False)
                                         Dim matched As SilaMicroVisionSessionRecord = Nothing
                                         If sessions IsNot Nothing Then
@@ -80,7 +80,7 @@ Public NotInheritable Class SilaCalbeRoProvider
 
                                         If matched Is Nothing Then Return Nothing
 
-                                        Return New SilaWhatsAppRemoteSessionSummary With {
+                                        Return New VelratoWhatsAppRemoteSessionSummary With {
                                             .SessionId = matched.Id.ToString(Global.System.Globalization.CultureInfo.InvariantCulture),
                                             .Name = If(matched.Name, String.Empty),
                                             .PhoneNumber = SafePhoneOrFallback(matched.PhoneNumber, String.Empty),
@@ -120,8 +120,8 @@ Public NotInheritable Class SilaCalbeRoProvider
         _accountTransport = accountTransport
     End Sub
 
-    Public Function CreateSessionAsync(request As SilaWhatsAppSessionCreateRequest,
-                                       cancellationToken As System.Threading.CancellationToken) As System.Threading.Tasks.Task(Of SilaWhatsAppSessionDetails) _
+    Public Function CreateSessionAsync(request As VelratoWhatsAppSessionCreateRequest,
+                                       cancellationToken As System.Threading.CancellationToken) As System.Threading.Tasks.Task(Of VelratoWhatsAppSessionDetails) _
         Implements ISilaWhatsAppProvider.CreateSessionAsync
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
         ' Arguments are checked before ExecuteProviderAsync runs, so these exceptions reach the
@@ -131,19 +131,19 @@ Public NotInheritable Class SilaCalbeRoProvider
         Dim normalizedPhone = SilaWhatsAppE164.Normalize(request.PhoneNumber)
         ' Builds a copy so the caller's request is left unchanged and the gateway sees the trimmed
         ' name and normalized phone.
-        Dim normalizedRequest As New SilaWhatsAppSessionCreateRequest With {
+        Dim normalizedRequest As New VelratoWhatsAppSessionCreateRequest With {
             .Name = request.Name.Trim(),
             .PhoneNumber = normalizedPhone
         }
 
-        Return ExecuteProviderAsync(Async Function() As Task(Of SilaWhatsAppSessionDetails)
+        Return ExecuteProviderAsync(Async Function() As Task(Of VelratoWhatsAppSessionDetails)
                                         Dim created = Await _gateway.CreateSessionAsync(normalizedRequest, cancellationToken).ConfigureAwait(False)
                                         ' A missing response or an id of 0 or less is invalid,
                                         ' since routing credentials require a positive id.
                                         If created Is Nothing OrElse created.Id <= 0 Then
                                             Throw New InvalidOperationException("WA_SESSION_CREATE_RESPONSE_INVALID")
                                         End If
-                                        Return New SilaWhatsAppSessionDetails With {
+                                        Return New VelratoWhatsAppSessionDetails With {
                                             .SessionId = created.Id.ToString(Global.System.Globalization.CultureInfo.InvariantCulture),
                                             .Status = NormalizeStatus(created.Status),
                                             .PhoneNumber = SafePhoneOrFallback(created.PhoneNumber, normalizedPhone),
@@ -152,17 +152,17 @@ Public NotInheritable Class SilaCalbeRoProvider
                                     End Function, cancellationToken, "WA_SESSION_REQUEST_FAILED", "تعذر إنشاء جلسة واتساب.")
     End Function
 
-    Public Function ListRemoteSessionsAsync(cancellationToken As System.Threading.CancellationToken) As System.Threading.Tasks.Task(Of System.Collections.Generic.IList(Of SilaWhatsAppRemoteSessionSummary)) _
+    Public Function ListRemoteSessionsAsync(cancellationToken As System.Threading.CancellationToken) As System.Threading.Tasks.Task(Of System.Collections.Generic.IList(Of VelratoWhatsAppRemoteSessionSummary)) _
         Implements ISilaWhatsAppRemoteSessionDiscoveryProvider.ListRemoteSessionsAsync
-        Return ExecuteProviderAsync(Async Function() As Task(Of IList(Of SilaWhatsAppRemoteSessionSummary))
+        Return ExecuteProviderAsync(Async Function() As Task(Of IList(Of VelratoWhatsAppRemoteSessionSummary))
                                         Dim sessions = Await _gateway.ListSessionsAsync(cancellationToken).ConfigureAwait(False)
-                                        Dim result As New List(Of SilaWhatsAppRemoteSessionSummary)()
+                                        Dim result As New List(Of VelratoWhatsAppRemoteSessionSummary)()
                                         ' A Nothing list from the gateway yields an empty result,
                                         ' not an error.
                                         If sessions Is Nothing Then Return result
                                         For Each item In sessions
                                             If item Is Nothing OrElse item.Id <= 0 Then Continue For
-                                            result.Add(New SilaWhatsAppRemoteSessionSummary With {
+                                            result.Add(New VelratoWhatsAppRemoteSessionSummary With {
                                                 .SessionId = item.Id.ToString(Global.System.Globalization.CultureInfo.InvariantCulture),
                                                 .Name = If(item.Name, String.Empty),
                                                 .PhoneNumber = SafePhoneOrFallback(item.PhoneNumber, String.Empty),
@@ -344,18 +344,18 @@ Public NotInheritable Class SilaCalbeRoProvider
 
     Public Function UpdateSessionAsync(sessionId As String,
                                        request As SilaWhatsAppSessionUpdateRequest,
-                                       cancellationToken As System.Threading.CancellationToken) As System.Threading.Tasks.Task(Of SilaWhatsAppSessionDetails) _
+                                       cancellationToken As System.Threading.CancellationToken) As System.Threading.Tasks.Task(Of VelratoWhatsAppSessionDetails) _
         Implements ISilaWhatsAppSessionAdministrationProvider.UpdateSessionAsync
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
         Dim numericSessionId = RequireSessionId(sessionId)
-        Return ExecuteProviderAsync(Async Function() As Task(Of SilaWhatsAppSessionDetails)
+        Return ExecuteProviderAsync(Async Function() As Task(Of VelratoWhatsAppSessionDetails)
                                         Dim updated = Await _gateway.UpdateSessionAsync(numericSessionId, request, cancellationToken).ConfigureAwait(False)
                                         ' The response must echo the requested id. Any other id
                                         ' counts as an invalid response.
                                         If updated Is Nothing OrElse updated.Id <> numericSessionId Then
                                             Throw New InvalidOperationException("WA_SESSION_RESPONSE_INVALID")
                                         End If
-                                        Return New SilaWhatsAppSessionDetails With {
+                                        Return New VelratoWhatsAppSessionDetails With {
                                             .SessionId = numericSessionId.ToString(Global.System.Globalization.CultureInfo.InvariantCulture),
                                             .Status = NormalizeStatus(updated.Status),
                                             .PhoneNumber = SafePhoneOrFallback(updated.PhoneNumber, If(request.PhoneNumber, String.Empty)),
@@ -572,7 +572,7 @@ Public NotInheritable Class SilaCalbeRoProvider
 
     Private Shared Function SafeProviderException(ex As Exception,
                                                   fallbackCode As String,
-                                                  fallbackMessage As String) As SilaWhatsAppProviderException
+                                                  fallbackMessage As String) As VelratoWhatsAppProviderException
         ' Send operations are handed entirely to FromException. They skip the runtime mapping and
         ' retry classification below.
         If fallbackCode.StartsWith("WA_SEND_", StringComparison.Ordinal) Then
@@ -605,7 +605,7 @@ Public NotInheritable Class SilaCalbeRoProvider
             retryAfterSeconds = SilaWhatsAppFailureDiagnostics.ClassifySessionFailure(
                 ex, diagnosticCode, userMessage)
         End If
-        Return New SilaWhatsAppProviderException(diagnosticCode, userMessage, retryAfterSeconds,
+        Return New VelratoWhatsAppProviderException(diagnosticCode, userMessage, retryAfterSeconds,
             Nothing, diagnosticCode & "|" & ex.[GetType]().Name, ex)
     End Function
 
@@ -640,7 +640,7 @@ Public NotInheritable Class SilaCalbeRoProvider
             Return Await operation().ConfigureAwait(False)
         Catch ex As OperationCanceledException When cancellationToken.IsCancellationRequested
             Throw
-        Catch ex As SilaWhatsAppProviderException
+        Catch ex As VelratoWhatsAppProviderException
             Throw
         Catch ex As Exception
             Throw SafeProviderException(ex, diagnosticCode, userMessageArabic)

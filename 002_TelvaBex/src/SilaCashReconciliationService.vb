@@ -760,11 +760,11 @@ Public NotInheritable Class SilaCashReconciliationService
 
     Private Shared Function BuildCashAccountOptions(accounts As List(Of SilaJournalAccountInfo),
                                                     lineIndex As Integer,
-                                                    logContext As SilaAiLogContext) As List(Of SilaSuggestionOption)
-        Dim options As New List(Of SilaSuggestionOption)()
+                                                    logContext As SilaAiLogContext) As List(Of VelratoSuggestionOption)
+        Dim options As New List(Of VelratoSuggestionOption)()
         For Each account In If(accounts, New List(Of SilaJournalAccountInfo)())
             Dim label = BuildAccountDisplay(account.TreeParentName, account.TreeNum, account.TreeName)
-            options.Add(New SilaSuggestionOption() With {
+            options.Add(New VelratoSuggestionOption() With {
                 .EntityType = PendingCashAccount,
                 .EntityId = account.TreeId,
                 .Label = label,
@@ -776,10 +776,10 @@ Public NotInheritable Class SilaCashReconciliationService
     End Function
 
     Private Shared Function BuildAdjustmentOptions(accounts As List(Of SilaJournalAccountInfo),
-                                                   logContext As SilaAiLogContext) As List(Of SilaSuggestionOption)
-        Dim options As New List(Of SilaSuggestionOption)()
+                                                   logContext As SilaAiLogContext) As List(Of VelratoSuggestionOption)
+        Dim options As New List(Of VelratoSuggestionOption)()
         For Each account In If(accounts, New List(Of SilaJournalAccountInfo)())
-            options.Add(New SilaSuggestionOption() With {
+            options.Add(New VelratoSuggestionOption() With {
                 .EntityType = PendingAdjustmentAccount,
                 .EntityId = account.TreeId,
                 .Label = BuildAccountDisplay(account.TreeParentName, account.TreeNum, account.TreeName),
@@ -789,10 +789,10 @@ Public NotInheritable Class SilaCashReconciliationService
         Return options
     End Function
 
-    Private Shared Function BuildParentOptions(parents As List(Of SilaAccountParentInfo)) As List(Of SilaSuggestionOption)
-        Dim options As New List(Of SilaSuggestionOption)()
+    Private Shared Function BuildParentOptions(parents As List(Of SilaAccountParentInfo)) As List(Of VelratoSuggestionOption)
+        Dim options As New List(Of VelratoSuggestionOption)()
         For Each parent In If(parents, New List(Of SilaAccountParentInfo)())
-            options.Add(New SilaSuggestionOption() With {
+            options.Add(New VelratoSuggestionOption() With {
                 .EntityType = PendingParentAccount,
                 .EntityId = parent.TreeId,
                 .Label = BuildParentDisplay(parent),
@@ -824,7 +824,7 @@ Public NotInheritable Class SilaCashReconciliationService
     Private Shared Function SaveDraftSession(chatId As Long,
                                              draft As SilaCashReconciliationDraft,
                                              pendingEntityType As String,
-                                             options As List(Of SilaSuggestionOption)) As SilaPendingPlanSession
+                                             options As List(Of VelratoSuggestionOption)) As SilaPendingPlanSession
         ' The id is created once per draft and reused at every stage. Buttons from earlier
         ' messages therefore share it, which is why callbacks also check the stage.
         If draft.SessionId = "" Then draft.SessionId = Guid.NewGuid().ToString("N").Substring(0, 12)
@@ -837,7 +837,7 @@ Public NotInheritable Class SilaCashReconciliationService
             .CreatedAt = DateTime.Now,
             .ExpiresAt = DateTime.Now.AddMinutes(15)
         }
-        session.Options = If(options, New List(Of SilaSuggestionOption)())
+        session.Options = If(options, New List(Of VelratoSuggestionOption)())
         SilaAiSessionStore.SavePendingPlan(session)
         Return session
     End Function
@@ -985,7 +985,7 @@ Public NotInheritable Class SilaCashReconciliationService
 
     Private Shared Function FindOption(pending As SilaPendingPlanSession,
                                        entityType As String,
-                                       entityId As Integer) As SilaSuggestionOption
+                                       entityId As Integer) As VelratoSuggestionOption
         If pending Is Nothing OrElse pending.Options Is Nothing Then Return Nothing
         For Each [option] In pending.Options
             If [option] Is Nothing Then Continue For

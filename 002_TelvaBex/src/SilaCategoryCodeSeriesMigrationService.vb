@@ -29,7 +29,7 @@ Public NotInheritable Class SilaCategoryCodeSeriesMigrationService
     Public Shared Function MigrateWithinTransaction(connection As SqlConnection,
                                                     transaction As SqlTransaction,
                                                     applicationVersion As String,
-                                                    appliedUser As Long) As SilaItemMasterMigrationResult
+                                                    appliedUser As Long) As VelratoItemMasterMigrationResult
         If transaction Is Nothing OrElse Not Object.ReferenceEquals(transaction.Connection, connection) Then
             Throw New ArgumentException("ITEM_CATEGORY_CODE_SERIES_TRANSACTION_REQUIRED")
         End If
@@ -44,7 +44,7 @@ Public NotInheritable Class SilaCategoryCodeSeriesMigrationService
         ' Re-checked under the lock, because another process may have finished while this one
         ' waited. Missing base tables also end here as Skipped.
         If Not IsMigrationRequired(connection, transaction) Then
-            Return New SilaItemMasterMigrationResult() With {.Status = SilaItemMasterMigrationStatus.Skipped}
+            Return New VelratoItemMasterMigrationResult() With {.Status = SilaItemMasterMigrationStatus.Skipped}
         End If
         ' InfrastructureMissing only checks that TblItemCodeSeries exists, so its SeriesID column
         ' is required here before the key refers to it.
@@ -98,7 +98,7 @@ Public NotInheritable Class SilaCategoryCodeSeriesMigrationService
         If Not HasMarker(connection, transaction) Then
             Throw New InvalidOperationException("ITEM_MASTER_CATEGORY_CODE_SERIES_MARKER_MISSING")
         End If
-        Return New SilaItemMasterMigrationResult() With {.Status = SilaItemMasterMigrationStatus.Migrated}
+        Return New VelratoItemMasterMigrationResult() With {.Status = SilaItemMasterMigrationStatus.Migrated}
     End Function
 
     Private Shared Function InfrastructureMissing(connection As SqlConnection,

@@ -103,7 +103,7 @@ Public NotInheritable Class SilaCategoryPrinterMigrationService
     Public Shared Function MigrateWithinTransaction(connection As SqlConnection,
                                                     transaction As SqlTransaction,
                                                     applicationVersion As String,
-                                                    appliedUser As Long) As SilaItemMasterMigrationResult
+                                                    appliedUser As Long) As VelratoItemMasterMigrationResult
         If transaction Is Nothing OrElse Not Object.ReferenceEquals(transaction.Connection, connection) Then
             Throw New ArgumentException("ITEM_CATEGORY_PRINTER_TRANSACTION_REQUIRED")
         End If
@@ -122,7 +122,7 @@ Public NotInheritable Class SilaCategoryPrinterMigrationService
         ' waited. Missing base tables or a missing closure view also return Skipped here, before
         ' ReadinessFailure can report them.
         If Not IsMigrationRequired(connection, transaction) Then
-            Return New SilaItemMasterMigrationResult() With {.Status = SilaItemMasterMigrationStatus.Skipped}
+            Return New VelratoItemMasterMigrationResult() With {.Status = SilaItemMasterMigrationStatus.Skipped}
         End If
         Dim readiness = ReadinessFailure(connection, transaction)
         If readiness <> "" Then Throw New InvalidOperationException(readiness)
@@ -158,7 +158,7 @@ Public NotInheritable Class SilaCategoryPrinterMigrationService
         If Not HasMarker(connection, transaction, MigrationKey) Then
             Throw New InvalidOperationException("ITEM_MASTER_CATEGORY_PRINTER_MARKER_MISSING")
         End If
-        Return New SilaItemMasterMigrationResult() With {.Status = SilaItemMasterMigrationStatus.Migrated}
+        Return New VelratoItemMasterMigrationResult() With {.Status = SilaItemMasterMigrationStatus.Migrated}
     End Function
 
     Friend Shared Sub EnsurePrinterColumns(connection As SqlConnection,

@@ -22,7 +22,7 @@ Public NotInheritable Class SilaCloudPolicy
                String.Equals(registry, "A_TelvaBex", StringComparison.OrdinalIgnoreCase)
     End Function
 
-    Public Shared Function ResolveMode(saved As SilaCloudBinding, hasLegacyConnection As Boolean) As SilaConnectionMode
+    Public Shared Function ResolveMode(saved As VelratoCloudBinding, hasLegacyConnection As Boolean) As SilaConnectionMode
         Return If(saved IsNot Nothing, saved.Mode,
                   If(hasLegacyConnection, SilaConnectionMode.Local, SilaConnectionMode.Cloud))
     End Function
@@ -101,11 +101,11 @@ Public NotInheritable Class SilaCloudBindingStore
         _path = path
     End Sub
 
-    Public Function Load() As SilaCloudBinding
+    Public Function Load() As VelratoCloudBinding
         If Not File.Exists(_path) Then Return Nothing
         Try
             Dim clear = ProtectedData.Unprotect(File.ReadAllBytes(_path), Entropy, DataProtectionScope.CurrentUser)
-            Dim binding = JsonConvert.DeserializeObject(Of SilaCloudBinding)(Encoding.UTF8.GetString(clear))
+            Dim binding = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(Encoding.UTF8.GetString(clear))
             If binding Is Nothing OrElse Not [Enum].IsDefined(GetType(SilaConnectionMode), binding.Mode) Then Throw New InvalidDataException()
             Return binding
         Catch ex As Exception
@@ -113,7 +113,7 @@ Public NotInheritable Class SilaCloudBindingStore
         End Try
     End Function
 
-    Public Sub Save(binding As SilaCloudBinding)
+    Public Sub Save(binding As VelratoCloudBinding)
         Directory.CreateDirectory(Path.GetDirectoryName(_path))
         Dim tempPath = _path & "." & Guid.NewGuid().ToString("N") & ".tmp"
         Dim payload = ProtectedData.Protect(Encoding.UTF8.GetBytes(JsonConvert.SerializeObject(binding)), Entropy, DataProtectionScope.CurrentUser)

@@ -5,7 +5,7 @@ Public Class SilaCloudTrialPhoneProof
 End Class
 
 Public Class SilaCloudTrialVerification
-    Public Property Context As SilaCloudTrialPhoneContext
+    Public Property Context As VelratoCloudTrialPhoneContext
     Public Property Result As SilaCloudTrialPhoneProof
 End Class
 

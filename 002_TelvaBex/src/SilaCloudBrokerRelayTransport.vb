@@ -25,7 +25,7 @@ Friend NotInheritable Class SilaCloudBrokerRelayTransport
 
     Friend Shared Function CreateProvider(ByVal httpClient As HttpClient,
                                           ByVal phoneLookup As Func(Of String, String),
-                                          ByVal keyStore As SilaWhatsAppSessionKeyStore,
+                                          ByVal keyStore As VelratoWhatsAppSessionKeyStore,
                                           ByVal cooldownPath As String) As ISilaWhatsAppProvider
         ' Stays Nothing when the broker is not configured; the provider receives a Nothing
         ' transport in that case.

@@ -11,7 +11,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
         cancellation As CancellationToken,
         Optional verification As SilaCloudTrialVerification = Nothing,
         Optional initialPassword As String = Nothing,
-        Optional setup As SilaCloudCompanySetup = Nothing
+        Optional setup As VelratoCloudCompanySetup = Nothing
     ) As Task
         RequireSilaOnline()
         Initialize()
@@ -34,7 +34,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
             End If
             ' The JSON round-trip gives a separate copy, so _binding changes only after Store.Save
             ' succeeds. If saving throws, memory still matches what was last persisted.
-            Dim draft = JsonConvert.DeserializeObject(Of SilaCloudBinding)(JsonConvert.SerializeObject(_binding))
+            Dim draft = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(JsonConvert.SerializeObject(_binding))
             draft.TrialRequestId = verification.Context.RequestId.ToString()
             draft.EnrollmentNonce = verification.Context.RequestNonce
             draft.TrialSetup = setup
@@ -51,7 +51,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
             If verification.Context.RequestId.ToString() <> _binding.TrialRequestId OrElse verification.Context.RequestNonce <> _binding.EnrollmentNonce Then
                 Throw New InvalidOperationException("تغير طلب التجربة؛ أعد فتح الشاشة.")
             End If
-            Dim draft = JsonConvert.DeserializeObject(Of SilaCloudBinding)(JsonConvert.SerializeObject(_binding))
+            Dim draft = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(JsonConvert.SerializeObject(_binding))
             draft.TrialPhoneChallengeId = verification.Result.ChallengeId
             draft.TrialPhoneProof = verification.Result.Proof
             draft.TrialContact = verification.Result.Phone
@@ -76,7 +76,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
             If enrollment Is Nothing OrElse String.IsNullOrWhiteSpace(enrollment.DeviceToken) Then
                 Throw New InvalidOperationException("لم يكتمل الربط؛ أعد المحاولة لاستئناف الطلب.")
             End If
-            Dim boundDraft = JsonConvert.DeserializeObject(Of SilaCloudBinding)(JsonConvert.SerializeObject(_binding))
+            Dim boundDraft = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(JsonConvert.SerializeObject(_binding))
             boundDraft.DeviceToken = enrollment.DeviceToken
             boundDraft.ServiceUrl = ServiceUrl
             ' Once a device token exists, the one-time phone proof and the initial password are no

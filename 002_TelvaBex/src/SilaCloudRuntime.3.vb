@@ -68,25 +68,25 @@ Partial Public NotInheritable Class SilaCloudRuntime
         Await AuthorizeCompanyOpenAsync(company.DatabaseName, cancellation)
     End Function
 
-    Public Shared Async Function CreatePortableBackupAsync(company As Guid, password As String, cancellation As CancellationToken) As Task(Of SilaPortableBackupInfo)
+    Public Shared Async Function CreatePortableBackupAsync(company As Guid, password As String, cancellation As CancellationToken) As Task(Of VelratoPortableBackupInfo)
         Dim request = PendingBackupRequest(company)
         ' The request id is written to a file, so a retry after a failure reuses it.
         If request = Guid.Empty Then
             request = Guid.NewGuid()
             IO.File.WriteAllText(BackupRequestFile(company), JsonConvert.SerializeObject(request))
         End If
-        Return Await RequestAsync(Of SilaPortableBackupInfo)(
+        Return Await RequestAsync(Of VelratoPortableBackupInfo)(
             HttpMethod.Post, $"v1/companies/{company}/backups", New With {.RequestId = request, .AdministrationPassword = password},
             cancellation)
     End Function
 
     Public Shared Async Function PortableBackupStatusAsync(
-        request As Guid, cancellation As CancellationToken) As Task(Of SilaPortableBackupInfo)
-        Return Await RequestAsync(Of SilaPortableBackupInfo)(HttpMethod.Get, $"v1/backups/{request}", Nothing, cancellation)
+        request As Guid, cancellation As CancellationToken) As Task(Of VelratoPortableBackupInfo)
+        Return Await RequestAsync(Of VelratoPortableBackupInfo)(HttpMethod.Get, $"v1/backups/{request}", Nothing, cancellation)
     End Function
 
     Public Shared Async Function DownloadPortableBackupAsync(
-        info As SilaPortableBackupInfo, destination As String,
+        info As VelratoPortableBackupInfo, destination As String,
         progress As IProgress(Of Integer), cancellation As CancellationToken) As Task
         RequireSilaOnline()
         If info.State <> "Ready" OrElse Not info.Size.HasValue OrElse String.IsNullOrEmpty(info.Sha256) Then Throw New IO.InvalidDataException("النسخة غير جاهزة للتنزيل.")

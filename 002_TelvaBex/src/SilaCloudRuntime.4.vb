@@ -11,7 +11,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
         address As Uri,
         bearer As String,
         route As String,
-        info As SilaPortableBackupInfo,
+        info As VelratoPortableBackupInfo,
         destination As String,
         progress As IProgress(Of Integer),
         cancellation As CancellationToken,

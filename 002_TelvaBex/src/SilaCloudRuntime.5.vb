@@ -22,7 +22,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
         ' stale mode and is discarded.
         If generation <> _modeGeneration Then Throw New OperationCanceledException()
         If result Is Nothing OrElse String.IsNullOrWhiteSpace(result.DeviceToken) Then Throw New InvalidDataException("استجابة ربط غير مكتملة.")
-        Dim binding = New SilaCloudBinding With {
+        Dim binding = New VelratoCloudBinding With {
             .Mode = SilaConnectionMode.Online,
             .ServiceUrl = serviceUrl,
             .DeviceToken = result.DeviceToken,
@@ -110,7 +110,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
             If generation <> _modeGeneration OrElse Not IsOnlineBinding Then Throw New OperationCanceledException()
             ' The pending fields are cleared on a serialized copy, so the live binding changes
             ' only after the copy is saved.
-            Dim retired = JsonConvert.DeserializeObject(Of SilaCloudBinding)(JsonConvert.SerializeObject(_binding))
+            Dim retired = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(JsonConvert.SerializeObject(_binding))
             retired.PendingCompanyRequest = Nothing : retired.PendingCompanyName = Nothing
             Store.Save(retired) : _binding = retired : Throw
         End Try

@@ -87,13 +87,13 @@ Partial Public NotInheritable Class SilaCloudRuntime
             ' If the mode generation changes during the awaits, the operation cancels instead of
             ' committing.
             Dim generation = _modeGeneration
-            Dim checkpoint As SilaCloudBinding = CopyBinding(_binding)
+            Dim checkpoint As VelratoCloudBinding = CopyBinding(_binding)
             ' The current binding is checkpointed before anything is swapped, so its latest state
             ' goes back into the saved list.
             CheckpointAccount(checkpoint)
             Dim saved = checkpoint.SavedAccounts.FirstOrDefault(Function(entry) entry.AccountId = expected)
             If saved Is Nothing Then Throw New InvalidOperationException("العميل غير موجود على هذا الجهاز.")
-            Dim parked As SilaCloudBinding = JsonConvert.DeserializeObject(Of SilaCloudBinding)(saved.BindingJson)
+            Dim parked As VelratoCloudBinding = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(saved.BindingJson)
             Dim profile = Await RequestAsync(Of SilaCloudProfile)(HttpMethod.Get, "v1/profile", Nothing, cancellation,
                                                                   parked.ServiceUrl, parked.DeviceToken)
             SilaCloudPolicy.ConnectionString(profile, If(profile Is Nothing, "", profile.RegistryDatabase))
@@ -135,7 +135,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
                 ' the same service finds the same nonce.
                 nonceKey = Convert.ToBase64String(sha.ComputeHash(Encoding.UTF8.GetBytes(service & "|" & normalized)))
             End Using
-            Dim checkpoint As SilaCloudBinding = CopyBinding(_binding)
+            Dim checkpoint As VelratoCloudBinding = CopyBinding(_binding)
             CheckpointAccount(checkpoint)
             If Not checkpoint.AccountEnrollmentNonces.ContainsKey(nonceKey) Then
                 ' A nonce is created only once per key. It is two 32-character "N" GUIDs, 64
@@ -164,7 +164,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
             If generation <> _modeGeneration Then Throw New OperationCanceledException()
             ' A tenant already saved keeps its AccountId instead of getting a new entry.
             Dim existing = checkpoint.SavedAccounts.FirstOrDefault(Function(entry) entry.TenantId = profile.TenantId)
-            Dim binding As New SilaCloudBinding With {
+            Dim binding As New VelratoCloudBinding With {
                 .ServiceUrl = service,
                 .DeviceToken = enrollment.DeviceToken,
                 .AccountTenantId = profile.TenantId,
@@ -174,7 +174,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
                 .AccountEnrollmentNonces = New Dictionary(Of String, String)(checkpoint.AccountEnrollmentNonces)}
             binding.AccountEnrollmentNonces.Remove(nonceKey)
             If existing IsNot Nothing Then
-                Dim previous As SilaCloudBinding = JsonConvert.DeserializeObject(Of SilaCloudBinding)(existing.BindingJson)
+                Dim previous As VelratoCloudBinding = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(existing.BindingJson)
                 binding.LastDatabase = previous.LastDatabase
                 ' Pending activation requests carry over only under the same device token. A
                 ' different token with pending requests is refused rather than dropping them.

@@ -5,7 +5,7 @@ Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaCloudRuntime
-    Private Shared _binding As SilaCloudBinding
+    Private Shared _binding As VelratoCloudBinding
     Private Shared _profile As SilaCloudProfile
     Private Shared _loadFailure As Exception
     Private Shared _profileRequestVersion As Integer
@@ -27,7 +27,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
         ' Changes go to a JSON round-trip copy and replace _binding only after Store.Save
         ' returns, so a failed save leaves the in-memory binding untouched. Every later
         ' copy-save-swap in this class follows the same order.
-        Dim binding = JsonConvert.DeserializeObject(Of SilaCloudBinding)(JsonConvert.SerializeObject(_binding))
+        Dim binding = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(JsonConvert.SerializeObject(_binding))
         binding.PendingAdministrationJson = Nothing
         binding.TrialRequestId = Nothing
         binding.PendingCompanyRequest = Nothing
@@ -105,7 +105,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
             _binding.DraftTrialContext Is Nothing AndAlso _
             Not _binding.DraftSendRequestId.HasValue AndAlso _
             String.IsNullOrEmpty(_binding.TrialContact) Then Return
-        Dim binding = JsonConvert.DeserializeObject(Of SilaCloudBinding)(JsonConvert.SerializeObject(_binding))
+        Dim binding = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(JsonConvert.SerializeObject(_binding))
         binding.TrialRequestId = Nothing
         binding.EnrollmentNonce = Nothing
         binding.TrialCustomerName = Nothing
@@ -253,7 +253,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
             Throw New ArgumentException("أدخل رقم الواتساب الصحيح.")
         Return phone
     End Function
-    Public Shared Function CreateTrialPhoneContext() As SilaCloudTrialPhoneContext
+    Public Shared Function CreateTrialPhoneContext() As VelratoCloudTrialPhoneContext
         RequireSilaOnline()
         Initialize()
         If Not IsOnline OrElse IsBound Then Throw New InvalidOperationException("التحقق متاح للتجربة الجديدة فقط.")
@@ -262,12 +262,12 @@ Partial Public NotInheritable Class SilaCloudRuntime
         If Not PendingTrial AndAlso _binding.DraftTrialContext IsNot Nothing Then _
             Return _binding.DraftTrialContext
 
-        Dim context As New SilaCloudTrialPhoneContext() With { _
+        Dim context As New VelratoCloudTrialPhoneContext() With { _
             .RequestId = If(PendingTrial, Guid.Parse(_binding.TrialRequestId), Guid.NewGuid()), _
             .RequestNonce = If(PendingTrial, _binding.EnrollmentNonce, _
                 Guid.NewGuid().ToString("N") & Guid.NewGuid().ToString("N")), _
             .Fingerprint = SilaActivationRuntime.GetCurrentDeviceFingerprint()}
-        Dim binding = JsonConvert.DeserializeObject(Of SilaCloudBinding)(JsonConvert.SerializeObject(_binding))
+        Dim binding = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(JsonConvert.SerializeObject(_binding))
         binding.DraftTrialContext = context
         ' The context is saved before it is returned, so a restart between request and verify
         ' reuses the same RequestId, nonce and fingerprint.
@@ -285,7 +285,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
             _binding.DraftSendPhone = phone AndAlso _binding.DraftSendCompany = company Then _
             Return _binding.DraftSendRequestId.Value
 
-        Dim binding = JsonConvert.DeserializeObject(Of SilaCloudBinding)(JsonConvert.SerializeObject(_binding))
+        Dim binding = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(JsonConvert.SerializeObject(_binding))
         binding.DraftSendRequestId = Guid.NewGuid()
         binding.DraftSendPhone = phone
         binding.DraftSendCompany = company
@@ -293,17 +293,17 @@ Partial Public NotInheritable Class SilaCloudRuntime
         _binding = binding
         Return binding.DraftSendRequestId.Value
     End Function
-    Public Shared Function RequestTrialPhoneAsync(ByVal context As SilaCloudTrialPhoneContext, _
+    Public Shared Function RequestTrialPhoneAsync(ByVal context As VelratoCloudTrialPhoneContext, _
         ByVal phone As String, ByVal country As String, ByVal cancellation As CancellationToken, _
         Optional ByVal companyName As String = Nothing, Optional ByVal sendRequestId As Guid? = Nothing) _
-        As Task(Of SilaCloudTrialPhoneChallenge)
+        As Task(Of VelratoCloudTrialPhoneChallenge)
         RequireSilaOnline()
-        Return RequestAsync(Of SilaCloudTrialPhoneChallenge)(HttpMethod.Post, "v1/trial-phone/request", _
+        Return RequestAsync(Of VelratoCloudTrialPhoneChallenge)(HttpMethod.Post, "v1/trial-phone/request", _
             New With {.Phone = phone, .CountryCode = country, .CompanyName = companyName, _
                 .SendRequestId = sendRequestId, .Fingerprint = context.Fingerprint, _
                 .RequestId = context.RequestId, .RequestNonce = context.RequestNonce}, cancellation, ServiceUrl, Nothing)
     End Function
-    Public Shared Function VerifyTrialPhoneAsync(ByVal context As SilaCloudTrialPhoneContext, _
+    Public Shared Function VerifyTrialPhoneAsync(ByVal context As VelratoCloudTrialPhoneContext, _
         ByVal challenge As Guid, ByVal code As String, ByVal cancellation As CancellationToken) _
         As Task(Of SilaCloudTrialPhoneProof)
         RequireSilaOnline()
@@ -453,7 +453,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
         If String.IsNullOrEmpty(_binding.PendingAdministrationJson) Then
             request.RequestId = Guid.NewGuid()
             request.AdministrationPassword = Nothing
-            Dim binding = JsonConvert.DeserializeObject(Of SilaCloudBinding)(JsonConvert.SerializeObject(_binding))
+            Dim binding = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(JsonConvert.SerializeObject(_binding))
             binding.PendingAdministrationJson = JsonConvert.SerializeObject(request)
             Store.Save(binding)
             _binding = binding
@@ -465,7 +465,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
             request = PendingAdministration()
             If request.Action = "Create" AndAlso String.IsNullOrEmpty(request.InitialPassword) AndAlso initialPassword IsNot Nothing Then
                 request.InitialPassword = initialPassword
-                Dim binding = JsonConvert.DeserializeObject(Of SilaCloudBinding)(JsonConvert.SerializeObject(_binding))
+                Dim binding = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(JsonConvert.SerializeObject(_binding))
                 binding.PendingAdministrationJson = JsonConvert.SerializeObject(request)
                 Store.Save(binding)
                 _binding = binding
@@ -478,7 +478,7 @@ Partial Public NotInheritable Class SilaCloudRuntime
             Return Await RequestAsync(Of SilaCloudAdministrationInfo)(HttpMethod.Post, "v1/administration/jobs", request, cancellation, Nothing, Nothing)
         Catch ex As SilaCloudRequestException When ex.StatusCode >= 400 AndAlso ex.StatusCode < 500 AndAlso _
             ex.ServerCode <> "ADMINISTRATION_REQUEST_MISMATCH"
-            Dim binding = JsonConvert.DeserializeObject(Of SilaCloudBinding)(JsonConvert.SerializeObject(_binding))
+            Dim binding = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(JsonConvert.SerializeObject(_binding))
             binding.PendingAdministrationJson = Nothing
             Store.Save(binding)
             _binding = binding

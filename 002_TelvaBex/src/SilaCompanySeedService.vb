@@ -291,7 +291,7 @@ Public NotInheritable Class SilaCompanySeedService
 
     ''' <summary>يفعّل بادئات حروف الترقيم لكل أنواع المستندات.</summary>
     Public Shared Function ApplyLetterPrefixes(ByVal connectionString As String) As Integer
-        Return SilaDocumentNumbering.ApplyDefaultPrefixes(connectionString, 0L).Count
+        Return VelratoDocumentNumbering.ApplyDefaultPrefixes(connectionString, 0L).Count
     End Function
 
     ''' <summary>

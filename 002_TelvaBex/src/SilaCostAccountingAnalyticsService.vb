@@ -395,7 +395,7 @@ Public NotInheritable Class SilaCostAccountingAnalyticsService
     ''' of the current month through today, and UsedDefaultDate adds a note to the report.
     ''' </summary>
     Private Shared Sub ApplyDateRange(draft As SilaCostAccountingDraft, logContext As SilaAiLogContext)
-        Dim draftRange = SilaDateRangeResolver.Resolve(draft.OriginalText, New SilaPlanDateRange(), logContext)
+        Dim draftRange = SilaDateRangeResolver.Resolve(draft.OriginalText, New VelratoPlanDateRange(), logContext)
         If draftRange IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(draftRange.From) AndAlso Not String.IsNullOrWhiteSpace(draftRange.To) Then
             draft.FromDate = draftRange.From
             draft.ToDate = draftRange.To
@@ -580,7 +580,7 @@ Public NotInheritable Class SilaCostAccountingAnalyticsService
     Private Shared Function ResolveOneCostCenter(chatId As Long, draft As SilaCostAccountingDraft, sourceText As String, pendingType As String, logContext As SilaAiLogContext) As SilaProcessResult
         ' Returns Nothing when the id was written into the draft. Otherwise it returns a picker or
         ' a not-found failure for the caller to send back.
-        Dim resolution = SilaCostCenterResolver.Resolve(New SilaEntityRef("cost_center") With {.Text = sourceText}, logContext)
+        Dim resolution = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = sourceText}, logContext)
 
         If resolution IsNot Nothing AndAlso resolution.IsResolved Then
             If pendingType = EntitySecondCostCenter Then
@@ -596,12 +596,12 @@ Public NotInheritable Class SilaCostAccountingAnalyticsService
         End If
 
         If resolution IsNot Nothing AndAlso resolution.Suggestions IsNot Nothing AndAlso resolution.Suggestions.Count > 0 Then
-            Dim options As New List(Of SilaSuggestionOption)()
+            Dim options As New List(Of VelratoSuggestionOption)()
             For Each [option] In resolution.Suggestions
                 ' Suggestions without a positive id are dropped. If none remain,
                 ' BuildCostCenterPicker answers with clarifyCost.
                 If [option] IsNot Nothing AndAlso [option].EntityId > 0 Then
-                    options.Add(New SilaSuggestionOption() With {
+                    options.Add(New VelratoSuggestionOption() With {
                         .EntityType = pendingType,
                         .EntityId = [option].EntityId,
                         .Label = [option].Label,
@@ -617,7 +617,7 @@ Public NotInheritable Class SilaCostAccountingAnalyticsService
         Return SilaProcessResult.CreateFailure(T("notFoundCost") & """" & sourceText & """." & vbCrLf & T("clarifyCost"), "")
     End Function
 
-    Private Shared Function BuildCostCenterPicker(chatId As Long, draft As SilaCostAccountingDraft, options As List(Of SilaSuggestionOption), pendingType As String, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function BuildCostCenterPicker(chatId As Long, draft As SilaCostAccountingDraft, options As List(Of VelratoSuggestionOption), pendingType As String, logContext As SilaAiLogContext) As SilaProcessResult
         If options Is Nothing OrElse options.Count = 0 Then
             Return SilaProcessResult.CreateFailure(T("clarifyCost"), "")
         End If

@@ -1129,8 +1129,8 @@ Public NotInheritable Class SilaCrmService
         End Using
     End Function
 
-    Public Function GeneralSettings() As SilaCrmGeneralSettings
-        Dim result As New SilaCrmGeneralSettings
+    Public Function GeneralSettings() As VelratoCrmGeneralSettings
+        Dim result As New VelratoCrmGeneralSettings
         Using c = OpenConnection()
             ' Without the newer schema the defaults come back with Available left False.
             If Not TasksSchemaCached(c) Then Return result

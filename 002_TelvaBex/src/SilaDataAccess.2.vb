@@ -44,13 +44,13 @@ Partial Public Class SilaDataAccess
         End Try
     End Function
 
-    Public Function AddUserHistoryRows(rows As IEnumerable(Of SilaUserHistoryBatchEntry)) As String
+    Public Function AddUserHistoryRows(rows As IEnumerable(Of VelratoUserHistoryBatchEntry)) As String
         If rows Is Nothing Then
             ' A null argument throws, but database failures come back as the returned message.
             Throw New ArgumentNullException("rows")
         End If
         ' Null entries are dropped. If none remain, no connection is opened.
-        Dim captured As List(Of SilaUserHistoryBatchEntry) = rows.Where(Function(row) row IsNot Nothing).ToList()
+        Dim captured As List(Of VelratoUserHistoryBatchEntry) = rows.Where(Function(row) row IsNot Nothing).ToList()
         If captured.Count = 0 Then
             Return ""
         End If
@@ -79,7 +79,7 @@ Partial Public Class SilaDataAccess
     ''' Appends the captured history rows to an existing SQL command. The statement remains
     ''' compatible with legacy databases by checking the optional VerNumber column first.
     ''' </summary>
-    Friend Shared Sub AppendUserHistoryInserts(command As SqlCommand, sql As StringBuilder, captured As IList(Of SilaUserHistoryBatchEntry))
+    Friend Shared Sub AppendUserHistoryInserts(command As SqlCommand, sql As StringBuilder, captured As IList(Of VelratoUserHistoryBatchEntry))
         ' The column check runs once per batch. As on the single-row path, each versioned insert
         ' is deferred through sp_executesql, so a database without VerNumber can still compile the
         ' batch.
@@ -96,7 +96,7 @@ Partial Public Class SilaDataAccess
 
             ' Row-specific parameter names are necessary because one command object may
             ' insert many captured entries in the same round-trip.
-            Dim e As SilaUserHistoryBatchEntry = captured(i)
+            Dim e As VelratoUserHistoryBatchEntry = captured(i)
             ' These names must match the suffixed placeholders appended above for the same index.
             command.Parameters.Add("@DocumentType" & p, SqlDbType.BigInt).Value = e.DocumentType
             command.Parameters.Add("@DocumentID" & p, SqlDbType.BigInt).Value = e.DocumentID

@@ -10,12 +10,12 @@ Partial Public Class SilaDataAccess
     ''' Every other failure, including a missing permission, is rolled back and reported through
     ''' ErrorMessage with Identity 0.
     ''' </summary>
-    Friend Function SaveNewWorkOrderAtomic(container As Control, saveUser As Long, generateName As Boolean, itemName As String, unitName As String, quantity As Decimal, Optional beforeCommit As Action = Nothing) As SilaIdentityInsertResult
+    Friend Function SaveNewWorkOrderAtomic(container As Control, saveUser As Long, generateName As Boolean, itemName As String, unitName As String, quantity As Decimal, Optional beforeCommit As Action = Nothing) As VelratoIdentityInsertResult
         If container Is Nothing Then
             Throw New ArgumentNullException("container")
         End If
 
-        Dim result As New SilaIdentityInsertResult() With {.Identity = 0, .ErrorMessage = "", .UsedAtomicIdentity = True}
+        Dim result As New VelratoIdentityInsertResult() With {.Identity = 0, .ErrorMessage = "", .UsedAtomicIdentity = True}
         Dim connectionString As String = SQLconn.ConnectionString
         Dim operationTime As DateTime = DateTime.Now
 
@@ -335,7 +335,7 @@ Partial Public Class SilaDataAccess
         saveUser As Long,
         container As Control,
         Optional linkedFatoraId As Long = 0,
-        Optional linkedDocumentType As Long = 0) As SilaIdentityInsertResult
+        Optional linkedDocumentType As Long = 0) As VelratoIdentityInsertResult
         If container Is Nothing Then
             Throw New ArgumentNullException("container")
         End If
@@ -352,7 +352,7 @@ Partial Public Class SilaDataAccess
     ''' <summary>
     ''' The text format of fieldAndValue is whatever AddFieldAndValue accepts.
     ''' </summary>
-    Friend Function AddNewRowWithIdentityCached(tableName As String, identityColumn As String, saveUser As Long, fieldAndValue As String) As SilaIdentityInsertResult
+    Friend Function AddNewRowWithIdentityCached(tableName As String, identityColumn As String, saveUser As Long, fieldAndValue As String) As VelratoIdentityInsertResult
         If fieldAndValue Is Nothing Then
             Throw New ArgumentNullException("fieldAndValue")
         End If
@@ -370,7 +370,7 @@ Partial Public Class SilaDataAccess
         tableName As String,
         identityColumn As String,
         saveUser As Long,
-        values As IEnumerable(Of KeyValuePair(Of String, Object))) As SilaIdentityInsertResult
+        values As IEnumerable(Of KeyValuePair(Of String, Object))) As VelratoIdentityInsertResult
         Dim snapshot = SnapshotFieldValues(values)
         Return AddNewRowWithIdentityCachedCore(
             tableName,
@@ -393,7 +393,7 @@ Partial Public Class SilaDataAccess
         saveUser As Long,
         fillRow As Action(Of DataRow),
         linkedFatoraId As Long,
-        linkedDocumentType As Long) As SilaIdentityInsertResult
+        linkedDocumentType As Long) As VelratoIdentityInsertResult
         If String.IsNullOrWhiteSpace(tableName) Then
             Throw New ArgumentException("Table name is required.", "tableName")
         End If
@@ -402,7 +402,7 @@ Partial Public Class SilaDataAccess
             Throw New ArgumentException("Identity column is required.", "identityColumn")
         End If
 
-        Dim result As New SilaIdentityInsertResult() With {.Identity = 0, .ErrorMessage = "", .UsedAtomicIdentity = False}
+        Dim result As New VelratoIdentityInsertResult() With {.Identity = 0, .ErrorMessage = "", .UsedAtomicIdentity = False}
         Dim connectionString As String = SQLconn.ConnectionString
 
         Using con As New SqlConnection(connectionString)
@@ -548,8 +548,8 @@ Partial Public Class SilaDataAccess
     ''' so one failing does not stop the other. Their messages are joined with CR LF. Without a
     ''' transaction, one delete can persist while the other fails.
     ''' </summary>
-    Friend Function ReadOldJournalTreesAndCleanupNewQaid(fatoraId As Long, documentType As Long, captureOldTrees As Boolean) As SilaJournalCleanupResult
-        Dim result As New SilaJournalCleanupResult()
+    Friend Function ReadOldJournalTreesAndCleanupNewQaid(fatoraId As Long, documentType As Long, captureOldTrees As Boolean) As VelratoJournalCleanupResult
+        Dim result As New VelratoJournalCleanupResult()
         result.OldTrees.Columns.Add("TreeID", GetType(Object))
 
         Try

@@ -203,12 +203,12 @@ Partial Public Class SilaDataAccess
                "SELECT TOP(0) * FROM dbo.TblFatoraNisba;"
     End Function
 
-    Public Function GetItemRatiosRefreshForInvoice(connectionString As String, InvoiceID As Long, sheetID As Long) As SilaInvoiceItemRatioRefreshResult
+    Public Function GetItemRatiosRefreshForInvoice(connectionString As String, InvoiceID As Long, sheetID As Long) As VelratoInvoiceItemRatioRefreshResult
         Return GetItemRatiosRefreshForInvoice(connectionString, InvoiceID, sheetID, True)
     End Function
 
-    Public Function GetItemRatiosRefreshForInvoice(connectionString As String, InvoiceID As Long, sheetID As Long, loadExistingRows As Boolean) As SilaInvoiceItemRatioRefreshResult
-        Dim result As New SilaInvoiceItemRatioRefreshResult() With {.SchemaReady = False, .Rows = New DataTable(), .ErrorMessage = ""}
+    Public Function GetItemRatiosRefreshForInvoice(connectionString As String, InvoiceID As Long, sheetID As Long, loadExistingRows As Boolean) As VelratoInvoiceItemRatioRefreshResult
+        Dim result As New VelratoInvoiceItemRatioRefreshResult() With {.SchemaReady = False, .Rows = New DataTable(), .ErrorMessage = ""}
 
         Try
             Using conn As New SqlConnection(connectionString)
@@ -318,11 +318,11 @@ Partial Public Class SilaDataAccess
         Return InsertNewWithIdentityResult(SaveCulter, SaveUiCulture, ConnectionString, InsertSql, "TblFatora", "DocumentID", saveUserId).Identity
     End Function
 
-    Friend Function InsertNewWithIdentityResult(ByVal SaveCulter As CultureInfo, ByVal SaveUiCulture As CultureInfo, ByVal ConnectionString As String, ByVal InsertSql As String, ByVal TableName As String, ByVal IdentityColumn As String, ByVal saveUserId As Long) As SilaIdentityInsertResult
+    Friend Function InsertNewWithIdentityResult(ByVal SaveCulter As CultureInfo, ByVal SaveUiCulture As CultureInfo, ByVal ConnectionString As String, ByVal InsertSql As String, ByVal TableName As String, ByVal IdentityColumn As String, ByVal saveUserId As Long) As VelratoIdentityInsertResult
         ' Nothing for TableName, or a blank identity column, returns Identity 0 with a message and
         ' opens no connection.
         If TableName Is Nothing OrElse String.IsNullOrWhiteSpace(IdentityColumn) Then
-            Return New SilaIdentityInsertResult() With {
+            Return New VelratoIdentityInsertResult() With {
                 .Identity = 0,
                 .ErrorMessage = "تعذر تحديد جدول الترقيم أو عمود المفتاح الأساسي.",
                 .UsedAtomicIdentity = False
@@ -354,21 +354,21 @@ Partial Public Class SilaDataAccess
                             ' No row, or a NULL identity, is reported as Identity 0 with a message
                             ' rather than thrown.
                             If Not rd.Read() OrElse rd.IsDBNull(0) Then
-                                Return New SilaIdentityInsertResult() With {
+                                Return New VelratoIdentityInsertResult() With {
                                     .Identity = 0,
                                     .ErrorMessage = "لم يرجع جدول الترقيم رقم المستند الجديد.",
                                     .UsedAtomicIdentity = False
                                 }
                             End If
 
-                            Return New SilaIdentityInsertResult() With {
+                            Return New VelratoIdentityInsertResult() With {
                                 .Identity = Convert.ToInt64(rd.GetValue(0), CultureInfo.InvariantCulture),
                                 .ErrorMessage = "",
                                 .UsedAtomicIdentity = rd.GetBoolean(1)
                             }
                         End Using
                     Catch ex As Exception
-                        Return New SilaIdentityInsertResult() With {
+                        Return New VelratoIdentityInsertResult() With {
                             .Identity = 0,
                             .ErrorMessage = ex.Message,
                             .UsedAtomicIdentity = False
@@ -382,9 +382,9 @@ Partial Public Class SilaDataAccess
             System.Threading.Thread.CurrentThread.CurrentUICulture = currentUiCulture
         End Try
     End Function
-    Friend Function InsertNewWithIdentityResult(ByVal SaveCulter As CultureInfo, ByVal SaveUiCulture As CultureInfo, ByVal ConnectionString As String, ByVal InsertSql As String, ByVal TableName As String, ByVal IdentityColumn As String, ByVal saveUserId As Long, ByVal nextDocumentInvoiceId As Long, ByVal nextDocumentType As Long, ByVal sourceIdentityTableName As String, ByVal sourceIdentityColumn As String) As SilaIdentityInsertResult
+    Friend Function InsertNewWithIdentityResult(ByVal SaveCulter As CultureInfo, ByVal SaveUiCulture As CultureInfo, ByVal ConnectionString As String, ByVal InsertSql As String, ByVal TableName As String, ByVal IdentityColumn As String, ByVal saveUserId As Long, ByVal nextDocumentInvoiceId As Long, ByVal nextDocumentType As Long, ByVal sourceIdentityTableName As String, ByVal sourceIdentityColumn As String) As VelratoIdentityInsertResult
         If TableName Is Nothing OrElse String.IsNullOrWhiteSpace(IdentityColumn) Then
-            Return New SilaIdentityInsertResult() With {
+            Return New VelratoIdentityInsertResult() With {
                 .Identity = 0,
                 .ErrorMessage = "تعذر تحديد جدول الترقيم أو عمود المفتاح الأساسي.",
                 .UsedAtomicIdentity = False,
@@ -431,7 +431,7 @@ Partial Public Class SilaDataAccess
                                     String.Equals(rd.GetName(0), "IdentityValue", StringComparison.OrdinalIgnoreCase) AndAlso
                                     String.Equals(rd.GetName(1), "UsedAtomicIdentity", StringComparison.OrdinalIgnoreCase) Then
                                     If Not rd.Read() OrElse rd.IsDBNull(0) Then
-                                        Return New SilaIdentityInsertResult() With {
+                                        Return New VelratoIdentityInsertResult() With {
                                             .Identity = 0,
                                             .ErrorMessage = "لم يرجع جدول الترقيم رقم المستند الجديد.",
                                             .UsedAtomicIdentity = False,
@@ -439,7 +439,7 @@ Partial Public Class SilaDataAccess
                                         }
                                     End If
 
-                                    Return New SilaIdentityInsertResult() With {
+                                    Return New VelratoIdentityInsertResult() With {
                                         .Identity = Convert.ToInt64(rd.GetValue(0), CultureInfo.InvariantCulture),
                                         .ErrorMessage = "",
                                         .UsedAtomicIdentity = rd.GetBoolean(1),
@@ -450,7 +450,7 @@ Partial Public Class SilaDataAccess
 
                             ' Reached when no result set carries the IdentityValue and
                             ' UsedAtomicIdentity columns.
-                            Return New SilaIdentityInsertResult() With {
+                            Return New VelratoIdentityInsertResult() With {
                                 .Identity = 0,
                                 .ErrorMessage = "لم يرجع جدول الترقيم رقم المستند الجديد.",
                                 .UsedAtomicIdentity = False,
@@ -460,7 +460,7 @@ Partial Public Class SilaDataAccess
                     Catch ex As Exception
                         ' PreviousDocumentNo is kept even on failure if it was read before the
                         ' error.
-                        Return New SilaIdentityInsertResult() With {
+                        Return New VelratoIdentityInsertResult() With {
                             .Identity = 0,
                             .ErrorMessage = ex.Message,
                             .UsedAtomicIdentity = False,

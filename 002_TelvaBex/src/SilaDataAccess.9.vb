@@ -36,7 +36,7 @@ Friend NotInheritable Class SilaInvoiceLineEntryRequest
     Public Property KhazenaTreeID As Long
     Public Property LineFixSql As String = ""
     Public Property MutationStatements As IList(Of String)
-    Public Property HistoryEntries As IList(Of SilaUserHistoryBatchEntry)
+    Public Property HistoryEntries As IList(Of VelratoUserHistoryBatchEntry)
 End Class
 
 Friend NotInheritable Class SilaInvoiceLineEntryNotEligibleException
@@ -204,7 +204,7 @@ Partial Public Class SilaDataAccess
                 Using command = New SqlCommand("", acfk.Connection, acfk.Transaction)
                     command.CommandTimeout = 60
                     Dim sql = New StringBuilder()
-                    Dim historyRows = If(acfk.Request.HistoryEntries, New List(Of SilaUserHistoryBatchEntry)()).Where(Function(row) row IsNot Nothing).ToList()
+                    Dim historyRows = If(acfk.Request.HistoryEntries, New List(Of VelratoUserHistoryBatchEntry)()).Where(Function(row) row IsNot Nothing).ToList()
                     If historyRows.Count > 0 Then AppendUserHistoryInserts(command, sql, historyRows)
                     Dim assignments = New List(Of String)()
                     For Each field In acfl

@@ -22,7 +22,7 @@ Partial Public Class SilaDataAccess
     Private Sub CommitInvoiceJournalBatchOnce(invoice As Long, sheet As Long, qaid As Long, waitState As Decimal,
                     refreshBalances As Boolean, refreshStock As Boolean, costAsLastPurchase As Boolean,
                     expectedSnapshot As String, formType As Integer, relatedPosting As Action(Of SqlConnection, SqlTransaction),
-                    sales As SilaSalesInvoicePosting, upfrontAccounts As HashSet(Of Long), ByRef keyedAttempt As Boolean,
+                    sales As VelratoSalesInvoicePosting, upfrontAccounts As HashSet(Of Long), ByRef keyedAttempt As Boolean,
                     legacyOnly As Boolean)
         ' Keyed locking is used only when there is no related posting and legacy mode is off.
         ' Otherwise the transaction falls back to Serializable isolation.

@@ -104,7 +104,7 @@ Partial Public Class SilaDataAccess
                                          Optional ByVal expectedSnapshot As String = Nothing,
                                          Optional ByVal formType As Integer = 0,
                                          Optional ByVal relatedPosting As Action(Of SqlConnection, SqlTransaction) = Nothing,
-                                         Optional ByVal sales As SilaSalesInvoicePosting = Nothing)
+                                         Optional ByVal sales As VelratoSalesInvoicePosting = Nothing)
 
         ' qaid may be zero or negative only when a sales posting is supplied.
         If _invoiceJournalBatch Is Nothing OrElse invoice <= 0 OrElse sheet <= 0 OrElse (qaid <= 0 AndAlso sales Is Nothing) Then Throw New InvalidOperationException("بيانات دفعة قيد الفاتورة غير مكتملة.")

@@ -38,10 +38,10 @@ Public NotInheritable Class SilaDateRangeResolver
     {"اثنى عشر", 12}, {"اثني عشر", 12}, {"الثاني عشر", 12}, {"الثانى عشر", 12}
   }
 
-  Public Shared Function Resolve(userText As String, existingRange As SilaPlanDateRange,
-                                 Optional logContext As SilaAiLogContext = Nothing) As SilaPlanDateRange
+  Public Shared Function Resolve(userText As String, existingRange As VelratoPlanDateRange,
+                                 Optional logContext As SilaAiLogContext = Nothing) As VelratoPlanDateRange
     ' When existingRange is given, that same object is updated and returned.
-    Dim result = If(existingRange, New SilaPlanDateRange())
+    Dim result = If(existingRange, New VelratoPlanDateRange())
     Dim kind = If(result.Kind, "").Trim().ToLowerInvariant()
 
     Dim customFromDate As Date = Nothing
@@ -386,7 +386,7 @@ Public NotInheritable Class SilaDateRangeResolver
     Return True
   End Function
 
-  Private Shared Sub ApplyResolvedRange(result As SilaPlanDateRange,
+  Private Shared Sub ApplyResolvedRange(result As VelratoPlanDateRange,
                                         fromDate As Date,
                                         toDate As Date,
                                         source As String,

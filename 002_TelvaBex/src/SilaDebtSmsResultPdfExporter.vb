@@ -11,7 +11,7 @@ Public NotInheritable Class SilaDebtSmsResultPdfExporter
     ''' ينشئ PDF توحيدي لنتيجة إرسال المديونين عبر SilaPdfResultExporter.
     ''' </summary>
     Public Shared Function Export(
-        sendResult As SilaSmsSendResult,
+        sendResult As VelratoSmsSendResult,
         Optional logContext As SilaAiLogContext = Nothing
     ) As SilaPdfExportResult
 
@@ -73,7 +73,7 @@ Public NotInheritable Class SilaDebtSmsResultPdfExporter
     '  بناء التقرير
     ' ══════════════════════════════════════════════════════════════════
 
-    Private Shared Function BuildReport(sendResult As SilaSmsSendResult) As SilaGenericTableReport
+    Private Shared Function BuildReport(sendResult As VelratoSmsSendResult) As SilaGenericTableReport
         Dim report As New SilaGenericTableReport() With {
             .Title = B("2KrZgtix2YrYsSDYpdix2LPYp9mEINmF2LfYp9mE2KjYp9iqINin2YTYr9mK2YjZhiBTTVM="),
             .Caption = B("2KrZgtix2YrYsSDZhtiq2YrYrNipINil2LHYs9in2YQg2YXYt9in2YTYqNin2Kog2KfZhNiv2YrZiNmGIFNNUw=="),
@@ -117,7 +117,7 @@ Public NotInheritable Class SilaDebtSmsResultPdfExporter
         })
 
         If sendResult.LogRows IsNot Nothing Then
-            For Each logRow As SilaSmsSendLogRow In sendResult.LogRows
+            For Each logRow As VelratoSmsSendLogRow In sendResult.LogRows
                 If logRow Is Nothing Then Continue For
 
                 report.Rows.Add(New SilaGenericTableRow With {
@@ -173,7 +173,7 @@ Public NotInheritable Class SilaDebtSmsResultPdfExporter
     '  تصنيف نوع الصف
     ' ══════════════════════════════════════════════════════════════════
 
-    Private Shared Function DetermineRowKind(logRow As SilaSmsSendLogRow) As String
+    Private Shared Function DetermineRowKind(logRow As VelratoSmsSendLogRow) As String
         If logRow Is Nothing Then
             Return "normal"
         End If

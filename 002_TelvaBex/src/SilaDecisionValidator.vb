@@ -212,9 +212,9 @@ Public NotInheritable Class SilaDecisionValidator
         If decision.Entities Is Nothing Then decision.Entities = New SilaDecisionEntities()
         ' Runs for entities passed in as well as newly created ones.
         decision.Entities.EnsureDefaults()
-        If decision.DateRange Is Nothing Then decision.DateRange = New SilaPlanDateRange()
+        If decision.DateRange Is Nothing Then decision.DateRange = New VelratoPlanDateRange()
         If decision.GroupBy Is Nothing Then decision.GroupBy = New List(Of String)()
-        If decision.Sort Is Nothing Then decision.Sort = New List(Of SilaPlanSort)()
+        If decision.Sort Is Nothing Then decision.Sort = New List(Of VelratoPlanSort)()
         If String.IsNullOrWhiteSpace(decision.OutputPreference) Then decision.OutputPreference = "auto"
     End Sub
 
@@ -279,7 +279,7 @@ Public NotInheritable Class SilaDecisionValidator
         values.AddRange(unique)
     End Sub
 
-    Private Shared Sub NormalizeSort(sortItems As List(Of SilaPlanSort))
+    Private Shared Sub NormalizeSort(sortItems As List(Of VelratoPlanSort))
         If sortItems Is Nothing Then Exit Sub
 
         For Each item In sortItems

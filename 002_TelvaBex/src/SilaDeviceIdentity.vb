@@ -640,34 +640,34 @@ Public NotInheritable Class SilaDeviceIdentity
     ''' <summary>Builds the wire fingerprint for a server connection: the v2 device value on a server
     ''' that supports it, otherwise the legacy fingerprint. Once a clone was detected, neither the
     ''' accepted value nor the legacy fingerprint is sent along.</summary>
-    Public Shared Function ForServer(connection As SqlClient.SqlConnection, legacyFingerprint As String, timeoutSeconds As Integer) As SilaDeviceWire
+    Public Shared Function ForServer(connection As SqlClient.SqlConnection, legacyFingerprint As String, timeoutSeconds As Integer) As VelratoDeviceWire
         ' A blank legacy fingerprint means the legacy wire is sent even to a v2 server, and the
         ' capability probe is then not run.
         If String.IsNullOrWhiteSpace(legacyFingerprint) OrElse Not ServerSupports(connection, timeoutSeconds) Then
-            Return SilaDeviceWire.Legacy(legacyFingerprint)
+            Return VelratoDeviceWire.Legacy(legacyFingerprint)
         End If
 
         Dim identity As SilaDeviceIdentity = SilaDeviceIdentity.Current()
 
         If identity Is Nothing Then
-            Return SilaDeviceWire.Legacy(legacyFingerprint)
+            Return VelratoDeviceWire.Legacy(legacyFingerprint)
         End If
 
         Dim accepted, alternate As String
         If SilaDeviceIdentityStore.ReadCloneDetectedAt().HasValue Then
             ' After a clone mark only the fresh value goes out, so the copy cannot claim the
             ' original's accepted value or legacy fingerprint.
-            Return New SilaDeviceWire(identity.Hardware, Nothing, Nothing, FingerprintVersion, identity.Quality, True)
+            Return New VelratoDeviceWire(identity.Hardware, Nothing, Nothing, FingerprintVersion, identity.Quality, True)
         Else
             accepted = SilaDeviceIdentityStore.ReadAccepted()
             ' The previous value is sent only when it differs from the current one, so an
             ' unchanged device sends no alternate.
             alternate = If(Not String.IsNullOrEmpty(accepted) AndAlso Not String.Equals(accepted, identity.Hardware, StringComparison.Ordinal), accepted, Nothing)
-            Return New SilaDeviceWire(identity.Hardware, alternate, legacyFingerprint.Trim(), FingerprintVersion, identity.Quality, True)
+            Return New VelratoDeviceWire(identity.Hardware, alternate, legacyFingerprint.Trim(), FingerprintVersion, identity.Quality, True)
         End If
     End Function
 
-    Public Shared Sub RecordAccepted(wire As SilaDeviceWire)
+    Public Shared Sub RecordAccepted(wire As VelratoDeviceWire)
         If wire IsNot Nothing AndAlso wire.Enabled Then
             ' Only an enabled wire is stored; a legacy wire leaves the accepted value, clone mark
             ' and anchor untouched.

@@ -250,7 +250,7 @@ Public NotInheritable Class SilaDimensionUi
     ''' <summary>Project budget interaction for one tested line: a blocking crossing needs the
     ''' SkipProjectBudget permission and a confirmation; other alerts ask once. An accepted alert
     ''' is marked so it is not asked again. Returns False when the save must be cancelled.</summary>
-    Public Shared Function ConfirmProjectBudget(owner As IWin32Window, alert As SilaProjectBudgetAlert, cs As String) As Boolean
+    Public Shared Function ConfirmProjectBudget(owner As IWin32Window, alert As VelratoProjectBudgetAlert, cs As String) As Boolean
         If alert Is Nothing OrElse Not alert.NeedsAttention Then Return True
         Dim plannedText = SilaProjectStatementService.Amount(alert.Planned)
         Dim actualText = SilaProjectStatementService.Amount(alert.ActualAfter)

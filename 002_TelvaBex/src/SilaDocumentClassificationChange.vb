@@ -78,8 +78,8 @@ Public NotInheritable Class SilaDocumentClassificationChange
         End Try
     End Function
 
-    Public Shared Function SetDocumentLevel(identity As SilaDocumentClassificationIdentity,
-                                            newLevel As SilaDocumentClassificationLevel) As SilaDocumentClassificationChangeResult
+    Public Shared Function SetDocumentLevel(identity As VelratoDocumentClassificationIdentity,
+                                            newLevel As SilaDocumentClassificationLevel) As VelratoDocumentClassificationChangeResult
         If Not CanChange() Then
             Return Fail("NO_PERMISSION", "لا تملك صلاحية تغيير درجة السرية.")
         End If
@@ -101,9 +101,9 @@ Public NotInheritable Class SilaDocumentClassificationChange
     End Function
 
     Public Shared Function Execute(connectionString As String, actor As Long, clearance As SilaDocumentClassificationLevel,
-                                   identity As SilaDocumentClassificationIdentity,
+                                   identity As VelratoDocumentClassificationIdentity,
                                    newLevel As SilaDocumentClassificationLevel,
-                                   Optional computerName As String = "") As SilaDocumentClassificationChangeResult
+                                   Optional computerName As String = "") As VelratoDocumentClassificationChangeResult
         ' Family is looked up exactly as given, ordinal and case-sensitive. Unlike
         ' IsKnownFamily, this check does not trim or lowercase the value.
         If identity Is Nothing OrElse identity.IsNew OrElse Not Families.ContainsKey(identity.Family) Then
@@ -153,7 +153,7 @@ Public NotInheritable Class SilaDocumentClassificationChange
                             ' Result sets are scanned until the OldLevel row appears. If it
                             ' never does, the call falls through to the generic failure below.
                             If reader.FieldCount = 3 AndAlso reader.GetName(0) = "OldLevel" AndAlso reader.Read() Then
-                                Dim result As New SilaDocumentClassificationChangeResult With {
+                                Dim result As New VelratoDocumentClassificationChangeResult With {
                                     .Ok = True,
                                     .Code = "OK",
                                     .OldLevel = SilaDocumentClassification.Parse(reader.GetValue(0)),
@@ -184,7 +184,7 @@ Public NotInheritable Class SilaDocumentClassificationChange
     ''' "authority or sending database" branch would be undecidable; no
     ''' answered path: nothing to reopen).
     ''' </summary>
-    Public Shared Function BranchReadOnlyReason(identity As SilaDocumentClassificationIdentity) As String
+    Public Shared Function BranchReadOnlyReason(identity As VelratoDocumentClassificationIdentity) As String
         If identity Is Nothing OrElse identity.IsNew Then Return ""
         Try
             If Not SilaBranchMode.IsBranchDatabase Then Return ""
@@ -211,7 +211,7 @@ Public NotInheritable Class SilaDocumentClassificationChange
         Return ""
     End Function
 
-    Public Shared Function ReadStoredLevel(identity As SilaDocumentClassificationIdentity) As SilaDocumentClassificationLevel
+    Public Shared Function ReadStoredLevel(identity As VelratoDocumentClassificationIdentity) As SilaDocumentClassificationLevel
         ' An unknown family, a missing column, a missing row and any error all read as Normal.
         If identity Is Nothing OrElse identity.IsNew OrElse Not Families.ContainsKey(identity.Family) Then
             Return SilaDocumentClassificationLevel.Normal
@@ -243,7 +243,7 @@ Public NotInheritable Class SilaDocumentClassificationChange
     ''' The batch is built as text from fixed table and column names only. All values travel as
     ''' parameters.
     ''' </summary>
-    Friend Shared Function BuildBatch(identity As SilaDocumentClassificationIdentity,
+    Friend Shared Function BuildBatch(identity As VelratoDocumentClassificationIdentity,
                                       info As FamilyInfo,
                                       schema As HashSet(Of String)) As String
         Dim keyWhere As String = info.Key & "=@id" &
@@ -381,7 +381,7 @@ Public NotInheritable Class SilaDocumentClassificationChange
         Return "(SELECT MAX(L) FROM (" & String.Join(" UNION ALL ", parts) & ") s)"
     End Function
 
-    Private Shared Function FloorSql(identity As SilaDocumentClassificationIdentity, info As FamilyInfo,
+    Private Shared Function FloorSql(identity As VelratoDocumentClassificationIdentity, info As FamilyInfo,
                                      schema As HashSet(Of String), keyWhere As String) As String
         Select Case identity.Family
 
@@ -415,7 +415,7 @@ Public NotInheritable Class SilaDocumentClassificationChange
         End Select
     End Function
 
-    Private Shared Function ChildrenSql(identity As SilaDocumentClassificationIdentity, info As FamilyInfo,
+    Private Shared Function ChildrenSql(identity As VelratoDocumentClassificationIdentity, info As FamilyInfo,
                                         schema As HashSet(Of String)) As String
         Dim sb As New System.Text.StringBuilder()
         ' This expression is empty when its source columns are absent, and in that case no
@@ -537,7 +537,7 @@ Public NotInheritable Class SilaDocumentClassificationChange
         Return found
     End Function
 
-    Private Shared Function SuccessText(result As SilaDocumentClassificationChangeResult,
+    Private Shared Function SuccessText(result As VelratoDocumentClassificationChangeResult,
                                         requested As SilaDocumentClassificationLevel) As String
         Dim text As String = "صار المستند: " & SilaDocumentClassification.Caption(result.StoredLevel)
         ' The stored level is higher than requested when the source floor raised it.
@@ -555,7 +555,7 @@ Public NotInheritable Class SilaDocumentClassificationChange
         Return text & "."
     End Function
 
-    Private Shared Function FromSql(ex As SqlException) As SilaDocumentClassificationChangeResult
+    Private Shared Function FromSql(ex As SqlException) As VelratoDocumentClassificationChangeResult
         Dim message As String = If(ex.Message, "")
         ' Every THROW in the batch uses 51000, so the cause is told apart by the marker text
         ' in the message.
@@ -579,8 +579,8 @@ Public NotInheritable Class SilaDocumentClassificationChange
         Return Fail("FAILED", "لم تُحفظ درجة السرية. أعد المحاولة.")
     End Function
 
-    Private Shared Function Fail(code As String, message As String) As SilaDocumentClassificationChangeResult
-        Return New SilaDocumentClassificationChangeResult With {.Ok = False, .Code = code, .Message = message}
+    Private Shared Function Fail(code As String, message As String) As VelratoDocumentClassificationChangeResult
+        Return New VelratoDocumentClassificationChangeResult With {.Ok = False, .Code = code, .Message = message}
     End Function
 
     Private Shared Function CurrentActor() As Long

@@ -202,7 +202,7 @@ Public NotInheritable Class SilaDocumentLinkService
             ' Rows are grouped per source line and kind. A line missing from LineProgress is
             ' refused for every kind.
             For Each group In rows.Where(Function(item) item.SourceDocType = orderKey.DocType AndAlso item.SourceFatoraID = orderKey.FatoraID).GroupBy(Function(item) New With {Key item.SourceLineID, Key item.Kind})
-                Dim source As SilaOrderLineProgress = Nothing
+                Dim source As VelratoOrderLineProgress = Nothing
                 If Not progress.TryGetValue(group.Key.SourceLineID, source) Then
                     result.Problems.Add("سطر الأمر غير صالح للربط.")
                     Continue For

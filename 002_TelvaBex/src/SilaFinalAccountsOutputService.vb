@@ -33,8 +33,8 @@ Friend NotInheritable Class SilaFinalAccountsOutputService
     ''' Debit and credit lines are paired side by side by index. A grand total row is always
     ''' appended, even when both lists are empty.
     ''' </summary>
-    Friend Shared Function RowsForOutput(debit As IReadOnlyList(Of SilaFinalAccountsLine),
-                                        credit As IReadOnlyList(Of SilaFinalAccountsLine)) As DataTable
+    Friend Shared Function RowsForOutput(debit As IReadOnlyList(Of VelratoFinalAccountsLine),
+                                        credit As IReadOnlyList(Of VelratoFinalAccountsLine)) As DataTable
         Dim rows As New DataTable("StatementRows")
         For Each prefix In {"Debit", "Credit"}
             rows.Columns.Add(prefix & "Caption", GetType(String))
@@ -85,7 +85,7 @@ Friend NotInheritable Class SilaFinalAccountsOutputService
     ''' <summary>
     ''' Collects every id that some line names as its parent. Zero marks a root and is excluded.
     ''' </summary>
-    Private Shared Function ParentIds(lines As IReadOnlyList(Of SilaFinalAccountsLine)) As HashSet(Of Integer)
+    Private Shared Function ParentIds(lines As IReadOnlyList(Of VelratoFinalAccountsLine)) As HashSet(Of Integer)
         Dim result As New HashSet(Of Integer)()
         For Each line In lines
             If line.ParentNodeId <> 0 Then result.Add(line.ParentNodeId)
@@ -94,7 +94,7 @@ Friend NotInheritable Class SilaFinalAccountsOutputService
     End Function
 
     Private Shared Sub SetLine(row As DataRow, prefix As String,
-                               line As SilaFinalAccountsLine, parentIds As HashSet(Of Integer))
+                               line As VelratoFinalAccountsLine, parentIds As HashSet(Of Integer))
         row(prefix & "IsSummary") = line.IsSummary
         row(prefix & "IsRoot") = (line.ParentNodeId = 0)
         row(prefix & "Depth") = line.Depth
@@ -115,7 +115,7 @@ Friend NotInheritable Class SilaFinalAccountsOutputService
     ''' normal even if negative or a summary. Only after that do summaries and negative amounts get
     ''' their own styles.
     ''' </summary>
-    Private Shared Function LineStyle(line As SilaFinalAccountsLine, placement As SilaFinalAccountsPlacement) As Integer
+    Private Shared Function LineStyle(line As VelratoFinalAccountsLine, placement As VelratoFinalAccountsPlacement) As Integer
         If line.Kind = SilaFinalAccountsLineKind.GrossProfit OrElse line.Kind = SilaFinalAccountsLineKind.NetProfit Then
             Return StyleResult
         End If
@@ -124,7 +124,7 @@ Friend NotInheritable Class SilaFinalAccountsOutputService
         Return If(placement.Amount < 0D, StyleNegative, StyleNormal)
     End Function
 
-    Private Shared Function ShownAmount(line As SilaFinalAccountsLine) As Decimal
+    Private Shared Function ShownAmount(line As VelratoFinalAccountsLine) As Decimal
         Return If(line.ShowsPartial AndAlso line.PartialAmount.HasValue, line.PartialAmount.Value, line.TotalAmount)
     End Function
 

@@ -22,7 +22,7 @@ Friend NotInheritable Class SilaFinalAccountsTreeProjection
     ''' <returns>Read-only tree lines in the order produced by the report projection model.</returns>
     Friend Shared Function Build(result As SilaFinalAccountsResult,
                                  statement As SilaFinalAccountsStatement,
-                                 side As SilaFinalAccountsSide) As IReadOnlyList(Of SilaFinalAccountsLine)
+                                 side As SilaFinalAccountsSide) As IReadOnlyList(Of VelratoFinalAccountsLine)
         ' A null result is rejected before any working state is created.
         If result Is Nothing Then Throw New ArgumentNullException(NameOf(result))
         Return New StatementTree(result, statement, side).Build()
@@ -34,8 +34,8 @@ Friend NotInheritable Class SilaFinalAccountsTreeProjection
     ''' <param name="line">The immutable line being placed in the rendered tree.</param>
     ''' <param name="hasDisplayedChildren">Indicates whether the rendered tree contains child nodes under this line.</param>
     ''' <returns>The calculated owner or partial flag together with the amount for that mode.</returns>
-    Friend Shared Function Placement(line As SilaFinalAccountsLine,
-                                     hasDisplayedChildren As Boolean) As SilaFinalAccountsPlacement
+    Friend Shared Function Placement(line As VelratoFinalAccountsLine,
+                                     hasDisplayedChildren As Boolean) As VelratoFinalAccountsPlacement
         If line Is Nothing Then Throw New ArgumentNullException(NameOf(line))
         Dim computesSpecialAmount =
             line.Kind = SilaFinalAccountsLineKind.GrossProfit OrElse
@@ -48,9 +48,9 @@ Friend NotInheritable Class SilaFinalAccountsTreeProjection
         If line.ParentNodeId = 0 OrElse
            hasDisplayedChildren OrElse
            computesSpecialAmount Then
-            Return New SilaFinalAccountsPlacement(False, line.TotalAmount)
+            Return New VelratoFinalAccountsPlacement(False, line.TotalAmount)
         End If
-        Return New SilaFinalAccountsPlacement(True, If(line.PartialAmount, line.TotalAmount))
+        Return New VelratoFinalAccountsPlacement(True, If(line.PartialAmount, line.TotalAmount))
     End Function
 
     ''' <summary>
@@ -121,7 +121,7 @@ Friend NotInheritable Class SilaFinalAccountsTreeProjection
         ''' Projects the existing movement and balance artifacts into the finalized immutable line order.
         ''' </summary>
         ''' <returns>The complete immutable statement line sequence for the selected side.</returns>
-        Friend Function Build() As IReadOnlyList(Of SilaFinalAccountsLine)
+        Friend Function Build() As IReadOnlyList(Of VelratoFinalAccountsLine)
             Dim prefix As String
             Select Case _statement
                 Case SilaFinalAccountsStatement.Trading
@@ -141,7 +141,7 @@ Friend NotInheritable Class SilaFinalAccountsTreeProjection
 
             ' A statement with no prepared table produces an empty list rather than an error.
             Dim table = _result.LegacyTables.Tables(prefix & "Dt")
-            If table Is Nothing Then Return Array.Empty(Of SilaFinalAccountsLine)()
+            If table Is Nothing Then Return Array.Empty(Of VelratoFinalAccountsLine)()
 
             ' This must run before the row loop. NaturalSide caches a root's side on first
             ' use, and its last fallback reads _rootNets. If the nets were collected later, a
@@ -201,7 +201,7 @@ Friend NotInheritable Class SilaFinalAccountsTreeProjection
                 End If
             End If
 
-            Dim output As New List(Of SilaFinalAccountsLine)()
+            Dim output As New List(Of VelratoFinalAccountsLine)()
             For Each root In EmittableRoots()
                 ' Parent id 0 marks the grid's root level, and levels start at 1.
                 WriteLine(root, parentId:=0, level:=1, output)
@@ -625,7 +625,7 @@ Friend NotInheritable Class SilaFinalAccountsTreeProjection
         Private Sub WriteLine(line As DraftLine,
                               parentId As Integer,
                               level As Integer,
-                              output As List(Of SilaFinalAccountsLine))
+                              output As List(Of VelratoFinalAccountsLine))
             ' Identifiers are 1-based positions in the output. Because the tree is written in
             ' pre-order, every parent's identifier is smaller than its children's.
             Dim identifier = output.Count + 1
@@ -638,7 +638,7 @@ Friend NotInheritable Class SilaFinalAccountsTreeProjection
             ' subtree looks like. Other lines report their measured subtree depth.
             Dim depth = If(parentId = 0 AndAlso line.Kind <> SilaFinalAccountsLineKind.Account,
                             2, line.CalculateDepth())
-            output.Add(New SilaFinalAccountsLine(identifier, parentId, level, depth,
+            output.Add(New VelratoFinalAccountsLine(identifier, parentId, level, depth,
                                                  line.AccountId, line.Caption, directAmount,
                                                  line.CalculateTotal(), hasChildren, line.Kind))
             ' The synthesized movement child is written before the sorted real children, so it

@@ -18,7 +18,7 @@ Public NotInheritable Class SilaFinalReportService
     Private Shared capturedFinal As CapturedFinalState
 
     Private NotInheritable Class CapturedFinalState
-        Friend Context As SilaReportStudioContext
+        Friend Context As VelratoReportStudioContext
         Friend Branch As SilaFinancialBranchReadScope
         Friend Cost As Long
         Friend Project As Long
@@ -66,7 +66,7 @@ Public NotInheritable Class SilaFinalReportService
         ' used directly, candidates produce a picker, and no match ends the request with a message
         ' rather than running it unfiltered.
         If draft.CostCenterText <> "" AndAlso draft.CostCenterId <= 0 Then
-            Dim costCenterResolution = SilaCostCenterResolver.Resolve(New SilaEntityRef("cost_center") With {.Text = draft.CostCenterText}, logContext)
+            Dim costCenterResolution = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = draft.CostCenterText}, logContext)
             If costCenterResolution IsNot Nothing AndAlso costCenterResolution.IsResolved Then
                 draft.CostCenterId = costCenterResolution.ResolvedEntity.Id.Value
                 draft.CostCenterName = If(costCenterResolution.ResolvedEntity.Name, "")
@@ -190,7 +190,7 @@ Public NotInheritable Class SilaFinalReportService
 
         draft.ReportType = DetectReportType(draft.OriginalText, logContext)
 
-        Dim resolvedRange = SilaDateRangeResolver.Resolve(draft.OriginalText, New SilaPlanDateRange(), logContext)
+        Dim resolvedRange = SilaDateRangeResolver.Resolve(draft.OriginalText, New VelratoPlanDateRange(), logContext)
         If resolvedRange IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(resolvedRange.From) AndAlso Not String.IsNullOrWhiteSpace(resolvedRange.To) Then
             draft.FromDate = resolvedRange.From
             draft.ToDate = resolvedRange.To
@@ -252,16 +252,16 @@ Public NotInheritable Class SilaFinalReportService
     Private Shared Function BuildReportTypePicker(chatId As Long,
                                                   draft As SilaFinalReportDraft,
                                                   logContext As SilaAiLogContext) As SilaProcessResult
-        Dim options As New List(Of SilaSuggestionOption) From {
-            New SilaSuggestionOption With {.EntityType = EntityReportType, .EntityId = 1, .Label = "حساب المتاجرة"},
-            New SilaSuggestionOption With {.EntityType = EntityReportType, .EntityId = 2, .Label = "حساب الأرباح والخسائر"},
-            New SilaSuggestionOption With {.EntityType = EntityReportType, .EntityId = 3, .Label = "الميزانية"},
-            New SilaSuggestionOption With {.EntityType = EntityReportType, .EntityId = 4, .Label = "ملخص الدخل"}
+        Dim options As New List(Of VelratoSuggestionOption) From {
+            New VelratoSuggestionOption With {.EntityType = EntityReportType, .EntityId = 1, .Label = "حساب المتاجرة"},
+            New VelratoSuggestionOption With {.EntityType = EntityReportType, .EntityId = 2, .Label = "حساب الأرباح والخسائر"},
+            New VelratoSuggestionOption With {.EntityType = EntityReportType, .EntityId = 3, .Label = "الميزانية"},
+            New VelratoSuggestionOption With {.EntityType = EntityReportType, .EntityId = 4, .Label = "ملخص الدخل"}
         }
         ' Option 5 is offered only when the system type supports work in progress. BuildAndExport
         ' repeats the check because the draft may be replayed later.
         If IsWipReportAvailable() Then
-            options.Add(New SilaSuggestionOption With {.EntityType = EntityReportType, .EntityId = 5, .Label = "إنتاج تحت التشغيل"})
+            options.Add(New VelratoSuggestionOption With {.EntityType = EntityReportType, .EntityId = 5, .Label = "إنتاج تحت التشغيل"})
         End If
 
         Dim pending = New SilaPendingPlanSession With {
@@ -280,13 +280,13 @@ Public NotInheritable Class SilaFinalReportService
 
     Private Shared Function BuildCostCenterPicker(chatId As Long,
                                                   draft As SilaFinalReportDraft,
-                                                  suggestions As IEnumerable(Of SilaSuggestionOption),
+                                                  suggestions As IEnumerable(Of VelratoSuggestionOption),
                                                   logContext As SilaAiLogContext) As SilaProcessResult
-        Dim options As New List(Of SilaSuggestionOption)
+        Dim options As New List(Of VelratoSuggestionOption)
         If suggestions IsNot Nothing Then
             For Each item In suggestions
                 If item Is Nothing OrElse item.EntityId <= 0 Then Continue For
-                options.Add(New SilaSuggestionOption With {
+                options.Add(New VelratoSuggestionOption With {
                     .EntityType = EntityCostCenter,
                     .EntityId = item.EntityId,
                     .Label = item.Label,
@@ -1399,11 +1399,11 @@ Public NotInheritable Class SilaFinalReportService
         Return text.Substring(0, Math.Max(1, maxLength - 1)).TrimEnd() & "…"
     End Function
 
-    Friend Shared Function ReadCaptured(context As SilaReportStudioContext, reportType As String, fromDate As Date, toDate As Date, cost As Long, project As Long, branchID As Long, logContext As SilaAiLogContext) As SilaNativeFinalReportResult
+    Friend Shared Function ReadCaptured(context As VelratoReportStudioContext, reportType As String, fromDate As Date, toDate As Date, cost As Long, project As Long, branchID As Long, logContext As SilaAiLogContext) As VelratoNativeFinalReportResult
         Return ReadCapturedCore(context, reportType, fromDate, toDate, cost, project, branchID, logContext, False)
     End Function
 
-    Friend Shared Function ReadCapturedWithinRun(context As SilaReportStudioContext, reportType As String, fromDate As Date, toDate As Date, cost As Long, project As Long, branchID As Long, logContext As SilaAiLogContext) As SilaNativeFinalReportResult
+    Friend Shared Function ReadCapturedWithinRun(context As VelratoReportStudioContext, reportType As String, fromDate As Date, toDate As Date, cost As Long, project As Long, branchID As Long, logContext As SilaAiLogContext) As VelratoNativeFinalReportResult
         ' Reusing a run requires an active captured read for the same context. Otherwise the
         ' nested read would run without one.
         If Not SilaCapturedFinancialRead.IsForContext(context) Then
@@ -1412,7 +1412,7 @@ Public NotInheritable Class SilaFinalReportService
         Return ReadCapturedCore(context, reportType, fromDate, toDate, cost, project, branchID, logContext, True)
     End Function
 
-    Friend Shared Function ReadCapturedSelection(context As SilaReportStudioContext, reportType As String, fromDate As Date?, toDate As Date?, cost As Long, project As Long, branchID As Long, logContext As SilaAiLogContext) As SilaNativeFinalReportResult
+    Friend Shared Function ReadCapturedSelection(context As VelratoReportStudioContext, reportType As String, fromDate As Date?, toDate As Date?, cost As Long, project As Long, branchID As Long, logContext As SilaAiLogContext) As VelratoNativeFinalReportResult
         ' Both dates may be omitted together to cover all movement. Giving only one is refused
         ' here before any state is set.
         If fromDate.HasValue <> toDate.HasValue Then
@@ -1421,7 +1421,7 @@ Public NotInheritable Class SilaFinalReportService
         Return ReadCapturedCore(context, reportType, fromDate, toDate, cost, project, branchID, logContext, False)
     End Function
 
-    Private Shared Function ReadCapturedCore(context As SilaReportStudioContext, reportType As String, fromDate As Date?, toDate As Date?, cost As Long, project As Long, branchID As Long, logContext As SilaAiLogContext, reuseRead As Boolean) As SilaNativeFinalReportResult
+    Private Shared Function ReadCapturedCore(context As VelratoReportStudioContext, reportType As String, fromDate As Date?, toDate As Date?, cost As Long, project As Long, branchID As Long, logContext As SilaAiLogContext, reuseRead As Boolean) As VelratoNativeFinalReportResult
         ' Nested captured reads are rejected because the thread-static state holds a single scope.
         ' A second read would overwrite it, and the Finally below would then clear it for both.
         If capturedFinal IsNot Nothing Then Throw New InvalidOperationException("A final report read is already active.")
@@ -1435,7 +1435,7 @@ Public NotInheritable Class SilaFinalReportService
             Throw New ArgumentException("نوع التقرير غير معروف.")
         End If
 
-        Dim result As SilaNativeFinalReportResult
+        Dim result As VelratoNativeFinalReportResult
         Using SilaReportStudioService.EnterActor(context)
             SilaReportStudioService.DemandCurrentAuthority(context)
             If Not context.ReportAllowed("BarFinalReport") OrElse Not SilaWorkspaceAuthorizationService.CanCurrentUserViewAmounts() Then
@@ -1458,7 +1458,7 @@ Public NotInheritable Class SilaFinalReportService
             Dim scope = SilaFinancialStatementsScopedRead.CaptureScope(context.Source, branchID)
             If scope.Denied Then Throw New UnauthorizedAccessException(scope.UnavailableReason)
             If scope.UnavailableReason <> "" Then Throw New InvalidOperationException(scope.UnavailableReason)
-            Dim numberFormat = SilaNumberFormat.Capture(context.Source)
+            Dim numberFormat = VelratoNumberFormat.Capture(context.Source)
 
             Using captureRead = If(reuseRead, Nothing, SilaCapturedFinancialRead.Begin(context))
                 Dim state As New CapturedFinalState With {.Context = context, .Branch = scope, .Cost = cost, .Project = project, .FromDate = If(Not fromDate.HasValue, CType(Nothing, Date?), fromDate.Value.Date), .ToDate = If(Not toDate.HasValue, CType(Nothing, Date?), toDate.Value.Date)}
@@ -1517,7 +1517,7 @@ Public NotInheritable Class SilaFinalReportService
                     ' ExactFinalTable parses the unformatted source table rather than the report
                     ' rows. The returned table therefore keeps full decimal precision, independent
                     ' of display formatting.
-                    result = New SilaNativeFinalReportResult With {
+                    result = New VelratoNativeFinalReportResult With {
                         .Table = ExactFinalTable(source),
                         .Report = report,
                         .ScopeLabel = title,

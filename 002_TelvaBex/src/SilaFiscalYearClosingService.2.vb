@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 
 Partial Public NotInheritable Class SilaFiscalYearClosingService
 
-    Public Shared Function ExecuteZeroOnly(request As SilaFiscalYearClosingRequest) As SilaFiscalYearClosingResult
+    Public Shared Function ExecuteZeroOnly(request As SilaFiscalYearClosingRequest) As VelratoFiscalYearClosingResult
         ' The caller's request object is overwritten, so the run row records ZeroOnly whatever
         ' mode was passed in. Resume dispatches on that stored mode.
         request.Mode = SilaFiscalYearClosingMode.ZeroOnly
@@ -18,7 +18,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
         ' Checked after analysis and before any run row is created. A denied user leaves no run
         ' record behind.
         If Not SilaFinancialStatementsSchemaService.HasPermission("AllowFiscalYearZeroOnly", Nothing) Then
-            Return SilaFiscalYearClosingResult.Fail("لا تملك صلاحية تصفير الحركة وفتح سنة جديدة داخل قاعدة التشغيل.", 0)
+            Return VelratoFiscalYearClosingResult.Fail("لا تملك صلاحية تصفير الحركة وفتح سنة جديدة داخل قاعدة التشغيل.", 0)
         End If
 
         Dim connectionString As String = ResolveConnection(request)
@@ -111,7 +111,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             ' Zero-only mode posts no closing journal, so ClosingQaidID is 0 and OpeningQaidID
             ' carries the id returned by ApplySelectedOpening. BackupOverrideUsed comes from the
             ' backup errors, not from the request flag.
-            Return New SilaFiscalYearClosingResult() With {
+            Return New VelratoFiscalYearClosingResult() With {
                 .Success = True,
                 .RunID = runId,
                 .Status = SilaFiscalYearClosingRunStatus.Completed,
@@ -143,7 +143,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             ' A runId of 0 means the failure came before the run row was committed, so there is
             ' nothing to mark.
             If runId <> 0 Then TryMarkFailed(connectionString, runId, ex.Message)
-            Return SilaFiscalYearClosingResult.Fail("توقفت عملية التصفير بأمان ولم تُسجل كمكتملة." & Environment.NewLine & ex.Message, runId)
+            Return VelratoFiscalYearClosingResult.Fail("توقفت عملية التصفير بأمان ولم تُسجل كمكتملة." & Environment.NewLine & ex.Message, runId)
         End Try
     End Function
 
@@ -152,19 +152,19 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
     ''' again. Dispatch uses the stored ModeCode, and any mode other than SeparateDatabase or
     ''' ZeroOnly takes the same-database path.
     ''' </summary>
-    Public Shared Function [Resume](runId As Long) As SilaFiscalYearClosingResult
+    Public Shared Function [Resume](runId As Long) As VelratoFiscalYearClosingResult
         If runId <= 0 Then
-            Return SilaFiscalYearClosingResult.Fail("رقم عملية الترحيل غير صحيح.", 0)
+            Return VelratoFiscalYearClosingResult.Fail("رقم عملية الترحيل غير صحيح.", 0)
         End If
 
         If SilaBranchMode.IsBranchDatabase Then
-            Return SilaFiscalYearClosingResult.Fail(BranchDatabaseLine, runId)
+            Return VelratoFiscalYearClosingResult.Fail(BranchDatabaseLine, runId)
         End If
 
         Dim connectionString = SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
         Try
             Dim run = LoadRun(connectionString, runId)
-            If run Is Nothing Then Return SilaFiscalYearClosingResult.Fail("عملية الترحيل غير موجودة.", runId)
+            If run Is Nothing Then Return VelratoFiscalYearClosingResult.Fail("عملية الترحيل غير موجودة.", runId)
 
             ' A stored code with no matching enum member is cast without a check.
             Dim status = CType(Convert.ToInt32(run("StatusCode")), SilaFiscalYearClosingRunStatus)
@@ -178,7 +178,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
                                          runId)
                 Catch
                 End Try
-                Return New SilaFiscalYearClosingResult() With {
+                Return New VelratoFiscalYearClosingResult() With {
                     .Success = True,
                     .RunID = runId,
                     .Status = status,
@@ -195,28 +195,28 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             Dim mode = CType(Convert.ToInt32(run("ModeCode")), SilaFiscalYearClosingMode)
             If mode = SilaFiscalYearClosingMode.SeparateDatabase Then
                 If Not SilaFinancialStatementsSchemaService.HasPermission("AllowFiscalYearRollover", Nothing) Then
-                    Return SilaFiscalYearClosingResult.Fail("لا تملك صلاحية استكمال ترحيل سنة بقاعدة مستقلة.", runId)
+                    Return VelratoFiscalYearClosingResult.Fail("لا تملك صلاحية استكمال ترحيل سنة بقاعدة مستقلة.", runId)
                 End If
                 Return ResumeSeparateDatabaseRun(connectionString, run)
             End If
 
             If mode = SilaFiscalYearClosingMode.ZeroOnly Then
                 If Not SilaFinancialStatementsSchemaService.HasPermission("AllowFiscalYearZeroOnly", Nothing) Then
-                    Return SilaFiscalYearClosingResult.Fail("لا تملك صلاحية استكمال تصفير الحركة وفتح سنة جديدة.", runId)
+                    Return VelratoFiscalYearClosingResult.Fail("لا تملك صلاحية استكمال تصفير الحركة وفتح سنة جديدة.", runId)
                 End If
                 Return ResumeZeroOnlyRun(connectionString, run)
             End If
 
             If Not SilaFinancialStatementsSchemaService.HasPermission("AllowSameDatabaseClose", Nothing) Then
-                Return SilaFiscalYearClosingResult.Fail("لا تملك صلاحية استكمال إقفال سنة داخل نفس القاعدة.", runId)
+                Return VelratoFiscalYearClosingResult.Fail("لا تملك صلاحية استكمال إقفال سنة داخل نفس القاعدة.", runId)
             End If
             Return ResumeSameDatabaseRun(connectionString, run)
         Catch ex As Exception
-            Return SilaFiscalYearClosingResult.Fail(ex.Message, runId)
+            Return VelratoFiscalYearClosingResult.Fail(ex.Message, runId)
         End Try
     End Function
 
-    Private Shared Function ResumeZeroOnlyRun(connectionString As String, run As DataRow) As SilaFiscalYearClosingResult
+    Private Shared Function ResumeZeroOnlyRun(connectionString As String, run As DataRow) As VelratoFiscalYearClosingResult
         Dim runId = ToLong(run("RolloverID"))
         Dim currentDatabaseName = New SqlConnectionStringBuilder(connectionString).InitialCatalog
         Dim backupPath1 = ToText(run("BackupPath1"))
@@ -262,7 +262,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
                     transaction.Commit()
                     ' Runs after the commit. Any exception from here goes to the catch below.
                     UpdateActiveRegistry(connectionString, analysis.NewPeriodFromDate, analysis.NewPeriodToDate, runId)
-                    Return New SilaFiscalYearClosingResult() With {
+                    Return New VelratoFiscalYearClosingResult() With {
                         .Success = True,
                         .RunID = runId,
                         .Status = SilaFiscalYearClosingRunStatus.Completed,
@@ -279,7 +279,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             End Using
         Catch ex As Exception
             TryMarkFailed(connectionString, runId, ex.Message)
-            Return SilaFiscalYearClosingResult.Fail(ex.Message, runId)
+            Return VelratoFiscalYearClosingResult.Fail(ex.Message, runId)
         End Try
     End Function
 
@@ -287,7 +287,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
     ''' This path takes no backup. The closing journal, next annual period and completion commit in
     ''' one transaction.
     ''' </summary>
-    Private Shared Function ResumeSameDatabaseRun(connectionString As String, run As DataRow) As SilaFiscalYearClosingResult
+    Private Shared Function ResumeSameDatabaseRun(connectionString As String, run As DataRow) As VelratoFiscalYearClosingResult
         Dim runId = ToLong(run("RolloverID"))
         Try
             Using connection As New SqlConnection(connectionString)
@@ -303,26 +303,26 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
                     ' annual-next-period slot, and the opening id is 0.
                     UpdateRun(connection, transaction, runId, SilaFiscalYearClosingRunStatus.Completed, closingId, 0, Nothing, newPeriodId, "")
                     transaction.Commit()
-                    Return New SilaFiscalYearClosingResult() With {.Success = True, .RunID = runId, .Status = SilaFiscalYearClosingRunStatus.Completed, .ClosingQaidID = closingId, .Message = "تم استكمال إقفال السنة داخل نفس القاعدة."}
+                    Return New VelratoFiscalYearClosingResult() With {.Success = True, .RunID = runId, .Status = SilaFiscalYearClosingRunStatus.Completed, .ClosingQaidID = closingId, .Message = "تم استكمال إقفال السنة داخل نفس القاعدة."}
                 End Using
             End Using
         Catch ex As Exception
             TryMarkFailed(connectionString, runId, ex.Message)
-            Return SilaFiscalYearClosingResult.Fail(ex.Message, runId)
+            Return VelratoFiscalYearClosingResult.Fail(ex.Message, runId)
         End Try
     End Function
 
-    Private Shared Function ResumeSeparateDatabaseRun(connectionString As String, run As DataRow) As SilaFiscalYearClosingResult
+    Private Shared Function ResumeSeparateDatabaseRun(connectionString As String, run As DataRow) As VelratoFiscalYearClosingResult
         Dim runId = ToLong(run("RolloverID"))
         Dim archiveName = ToText(run("ArchiveDatabaseName"))
         ' Without a recorded archive name the run cannot be resumed, and a new run must be started
         ' instead.
-        If archiveName = "" Then Return SilaFiscalYearClosingResult.Fail("لم تصل العملية إلى إنشاء اسم قاعدة الأرشيف؛ ابدأ عملية جديدة بعد التحقق من النسخ الاحتياطية.", runId)
+        If archiveName = "" Then Return VelratoFiscalYearClosingResult.Fail("لم تصل العملية إلى إنشاء اسم قاعدة الأرشيف؛ ابدأ عملية جديدة بعد التحقق من النسخ الاحتياطية.", runId)
         Try
             ' An archive that is missing must be restored from one of the backups before resuming.
             ' It is not recreated here.
             If Not DatabaseExists(connectionString, archiveName) Then
-                Return SilaFiscalYearClosingResult.Fail("قاعدة الأرشيف غير موجودة. لا يمكن الاستكمال الآلي قبل استعادتها من إحدى النسختين الاحتياطيتين.", runId)
+                Return VelratoFiscalYearClosingResult.Fail("قاعدة الأرشيف غير موجودة. لا يمكن الاستكمال الآلي قبل استعادتها من إحدى النسختين الاحتياطيتين.", runId)
             End If
             Dim archiveConnection = BuildDatabaseConnectionString(connectionString, archiveName, False)
             Dim request = RequestFromRun(run)
@@ -372,7 +372,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
                     If request.PeriodID <> 0 Then MarkPeriodCompleted(activeWriteConnection, transaction, request.PeriodID, runId, request.OldPeriodName)
                     UpdateRun(activeWriteConnection, transaction, runId, SilaFiscalYearClosingRunStatus.Completed, closingId, newPeriodId, archiveName, annualNextPeriodId, "")
                     transaction.Commit()
-                    Return New SilaFiscalYearClosingResult() With {
+                    Return New VelratoFiscalYearClosingResult() With {
                         .Success = True,
                         .RunID = runId,
                         .Status = SilaFiscalYearClosingRunStatus.Completed,
@@ -386,7 +386,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             End Using
         Catch ex As Exception
             TryMarkFailed(connectionString, runId, ex.Message)
-            Return SilaFiscalYearClosingResult.Fail(ex.Message, runId)
+            Return VelratoFiscalYearClosingResult.Fail(ex.Message, runId)
         End Try
     End Function
 
@@ -414,8 +414,8 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
     ''' Only the stored columns are filled. Other analysis fields keep their defaults, so
     ''' HasAccountingWarnings is False on resume.
     ''' </summary>
-    Private Shared Function AnalysisFromRun(run As DataRow) As SilaFiscalYearClosingAnalysisResult
-        Return New SilaFiscalYearClosingAnalysisResult() With {
+    Private Shared Function AnalysisFromRun(run As DataRow) As VelratoFiscalYearClosingAnalysisResult
+        Return New VelratoFiscalYearClosingAnalysisResult() With {
             .PeriodID = ToLong(run("PeriodID")),
             .ApprovedIssueID = ToLong(run("ApprovedIssueID")),
             .PeriodFromDate = Convert.ToDateTime(run("PeriodFromDate")).Date,

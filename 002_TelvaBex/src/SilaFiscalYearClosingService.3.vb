@@ -9,16 +9,16 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
     Private Const Tolerance As Decimal = 0.0005D
 
 #Region "Reopen archived year and approved correction"
-    Public Shared Function ReopenArchivedYear(databaseName As String, reason As String) As SilaFiscalYearClosingResult
+    Public Shared Function ReopenArchivedYear(databaseName As String, reason As String) As VelratoFiscalYearClosingResult
         If SilaBranchMode.IsBranchDatabase Then
-            Return SilaFiscalYearClosingResult.Fail(BranchDatabaseLine, 0L)
+            Return VelratoFiscalYearClosingResult.Fail(BranchDatabaseLine, 0L)
         End If
 
         If Not SilaFinancialStatementsSchemaService.HasPermission("AllowReopenFiscalYear", Nothing) Then
-            Return SilaFiscalYearClosingResult.Fail("لا تملك صلاحية إعادة فتح سنة مؤرشفة.", 0L)
+            Return VelratoFiscalYearClosingResult.Fail("لا تملك صلاحية إعادة فتح سنة مؤرشفة.", 0L)
         End If
 
-        If String.IsNullOrWhiteSpace(reason) Then Return SilaFiscalYearClosingResult.Fail("سبب إعادة فتح السنة إلزامي.", 0L)
+        If String.IsNullOrWhiteSpace(reason) Then Return VelratoFiscalYearClosingResult.Fail("سبب إعادة فتح السنة إلزامي.", 0L)
 
         Dim companyConnection = SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
         Dim archive = NormalizeDatabaseName(databaseName)
@@ -56,7 +56,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
                     UpdateArchiveRegistryState(archive, 3)
                     ' ClosingQaidID carries the reversal journal here, not the original closing
                     ' journal.
-                    Return New SilaFiscalYearClosingResult With {.Success = True, .RunID = runID, .Status = SilaFiscalYearClosingRunStatus.ArchiveClosed, .ClosingQaidID = reversalId, .ArchiveDatabaseName = archive, .Message = "تم أخذ نسخة احتياطية وعكس القيد الختامي وفتح الأرشيف للتصحيح."}
+                    Return New VelratoFiscalYearClosingResult With {.Success = True, .RunID = runID, .Status = SilaFiscalYearClosingRunStatus.ArchiveClosed, .ClosingQaidID = reversalId, .ArchiveDatabaseName = archive, .Message = "تم أخذ نسخة احتياطية وعكس القيد الختامي وفتح الأرشيف للتصحيح."}
                 End Using
             End Using
         Catch ex As Exception
@@ -68,12 +68,12 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
                 Catch
                 End Try
             End If
-            Return SilaFiscalYearClosingResult.Fail(ex.Message, 0L)
+            Return VelratoFiscalYearClosingResult.Fail(ex.Message, 0L)
         End Try
     End Function
 
-    Public Shared Function BuildPriorYearAdjustment(runId As Long, approvedIssueId As Long) As SilaPriorYearAdjustmentResult
-        Dim result As New SilaPriorYearAdjustmentResult()
+    Public Shared Function BuildPriorYearAdjustment(runId As Long, approvedIssueId As Long) As VelratoPriorYearAdjustmentResult
+        Dim result As New VelratoPriorYearAdjustmentResult()
         If SilaBranchMode.IsBranchDatabase Then
             result.Message = BranchDatabaseLine
             Return result
@@ -183,8 +183,8 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
         Return result
     End Function
 
-    Public Shared Function PostPriorYearAdjustment(adjustmentId As Long) As SilaPriorYearAdjustmentResult
-        Dim result As New SilaPriorYearAdjustmentResult()
+    Public Shared Function PostPriorYearAdjustment(adjustmentId As Long) As VelratoPriorYearAdjustmentResult
+        Dim result As New VelratoPriorYearAdjustmentResult()
         If SilaBranchMode.IsBranchDatabase Then
             result.Message = BranchDatabaseLine
             Return result

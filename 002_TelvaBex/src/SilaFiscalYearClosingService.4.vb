@@ -137,7 +137,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
     ''' its archive. It then rewrites that rollover's snapshot, opening journal lines and cards in
     ''' one master transaction. Any exception is returned as a failure rather than thrown.
     ''' </summary>
-    Public Shared Function RealignLastRollover(Optional connectionString As String = Nothing) As SilaFiscalYearClosingResult
+    Public Shared Function RealignLastRollover(Optional connectionString As String = Nothing) As VelratoFiscalYearClosingResult
         Dim masterConnectionString As String
         Dim runID As Long
         Dim archiveDatabaseName As String
@@ -160,13 +160,13 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
                 ' "no previous rollover" message instead of a SQL error.
                 runParameters = Table(connection, Nothing, "IF OBJECT_ID(N'dbo.TblFiscalYearRollover',N'U') IS NULL SELECT TOP(0) 0 RolloverID ELSE SELECT TOP(1) RolloverID,ArchiveDatabaseName,PeriodFromDate,PeriodToDate,ISNULL(OpeningQaidID,0) OpeningQaidID FROM dbo.TblFiscalYearRollover WHERE StatusCode=@Completed AND ModeCode=@Mode AND ISNULL(ArchiveDatabaseName,N'')<>N'' ORDER BY RolloverID DESC", Parameter("@Completed", SqlDbType.Int, 7, 0), Parameter("@Mode", SqlDbType.Int, 1, 0))
             End Using
-            If runParameters.Rows.Count = 0 Then Return SilaFiscalYearClosingResult.Fail("لا يوجد ترحيل سابق بقاعدة مستقلة في هذه الشركة.", 0L)
+            If runParameters.Rows.Count = 0 Then Return VelratoFiscalYearClosingResult.Fail("لا يوجد ترحيل سابق بقاعدة مستقلة في هذه الشركة.", 0L)
             runID = ToLong(runParameters.Rows(0)("RolloverID"))
             archiveDatabaseName = ToText(runParameters.Rows(0)("ArchiveDatabaseName"))
             periodFrom = Convert.ToDateTime(runParameters.Rows(0)("PeriodFromDate")).Date
             periodTo = Convert.ToDateTime(runParameters.Rows(0)("PeriodToDate")).Date
             openingQaidID = ToLong(runParameters.Rows(0)("OpeningQaidID"))
-            If Not DatabaseExists(masterConnectionString, archiveDatabaseName) Then Return SilaFiscalYearClosingResult.Fail("قاعدة أرشيف السنة غير موجودة على هذا الخادم: " & archiveDatabaseName, runID)
+            If Not DatabaseExists(masterConnectionString, archiveDatabaseName) Then Return VelratoFiscalYearClosingResult.Fail("قاعدة أرشيف السنة غير موجودة على هذا الخادم: " & archiveDatabaseName, runID)
             ' The archive may be renamed here. The note reports the old and new names.
             intendedArchiveDatabaseName = RestoreIntendedArchiveName(masterConnectionString, archiveDatabaseName)
             archiveNameNote = If(String.Equals(intendedArchiveDatabaseName, archiveDatabaseName, StringComparison.OrdinalIgnoreCase), "", "صار اسم قاعدة الأرشيف " & intendedArchiveDatabaseName & " بدل " & archiveDatabaseName & ".")
@@ -187,7 +187,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             snapshotDifference = accountSnapshot.AsEnumerable().Sum(Function(row) ToDecimal(row("OpeningAmount")))
             ' Checked before the master database is opened, so an unbalanced archive leaves the
             ' master untouched.
-            If Math.Abs(snapshotDifference) > Tolerance Then Return SilaFiscalYearClosingResult.Fail("أرصدة الافتتاح المحسوبة من الأرشيف غير متوازنة بفرق " & snapshotDifference.ToString("n3") & "؛ لم يتغير شيء.", runID)
+            If Math.Abs(snapshotDifference) > Tolerance Then Return VelratoFiscalYearClosingResult.Fail("أرصدة الافتتاح المحسوبة من الأرشيف غير متوازنة بفرق " & snapshotDifference.ToString("n3") & "؛ لم يتغير شيء.", runID)
             Using masterConnection As New SqlClient.SqlConnection(masterConnectionString)
                 masterConnection.Open()
                 ' Serializable keeps the snapshot, journal and card rewrite consistent against
@@ -232,11 +232,11 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             End Using
             ' Drops pooled connections, so connections opened afterwards start on a new session.
             SqlConnection.ClearAllPools()
-            Return New SilaFiscalYearClosingResult() With {.Success = True, .RunID = runID, .Status = SilaFiscalYearClosingRunStatus.Completed, .OpeningQaidID = openingQaidID, .ArchiveDatabaseName = archiveDatabaseName, .Message = "طابقت أرصدة الافتتاح أرصدة نهاية السنة في الأرشيف (بالعملة المحلية وبكل عملة)." & If(openingLineCount = 0, "", Environment.NewLine & "أعيد بناء قيد الافتتاح: " & openingLineCount.ToString("n0") & " سطرًا.") & If(archiveNameNote = "", "", Environment.NewLine & archiveNameNote) & If(emptyBookCount = 0, "", Environment.NewLine & "الدفاتر التي لم يُكتب فيها مستند بعد تبدأ ترقيمها من 1.") & If(String.IsNullOrWhiteSpace(balancingNote), "", Environment.NewLine & balancingNote) & Environment.NewLine & "مستندات السنة الجديدة لم تتغير."}
+            Return New VelratoFiscalYearClosingResult() With {.Success = True, .RunID = runID, .Status = SilaFiscalYearClosingRunStatus.Completed, .OpeningQaidID = openingQaidID, .ArchiveDatabaseName = archiveDatabaseName, .Message = "طابقت أرصدة الافتتاح أرصدة نهاية السنة في الأرشيف (بالعملة المحلية وبكل عملة)." & If(openingLineCount = 0, "", Environment.NewLine & "أعيد بناء قيد الافتتاح: " & openingLineCount.ToString("n0") & " سطرًا.") & If(archiveNameNote = "", "", Environment.NewLine & archiveNameNote) & If(emptyBookCount = 0, "", Environment.NewLine & "الدفاتر التي لم يُكتب فيها مستند بعد تبدأ ترقيمها من 1.") & If(String.IsNullOrWhiteSpace(balancingNote), "", Environment.NewLine & balancingNote) & Environment.NewLine & "مستندات السنة الجديدة لم تتغير."}
         Catch ex As Exception
             ' RunID is reported as 0 here, even if the failure came after the rollover was
             ' identified.
-            Return SilaFiscalYearClosingResult.Fail("تعذرت مطابقة الافتتاح، ولم يتغير شيء: " & ex.Message, 0L)
+            Return VelratoFiscalYearClosingResult.Fail("تعذرت مطابقة الافتتاح، ولم يتغير شيء: " & ex.Message, 0L)
         End Try
     End Function
 

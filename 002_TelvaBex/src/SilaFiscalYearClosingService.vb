@@ -120,11 +120,11 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
         Return table
     End Function
 
-    Public Shared Function Analyze(ByVal request As SilaFiscalYearClosingRequest) As SilaFiscalYearClosingAnalysisResult
+    Public Shared Function Analyze(ByVal request As SilaFiscalYearClosingRequest) As VelratoFiscalYearClosingAnalysisResult
         Return AnalyzeCore(request, True)
     End Function
 
-    Friend Shared Function AnalyzeReadOnly(ByVal request As SilaFiscalYearClosingRequest) As SilaFiscalYearClosingAnalysisResult
+    Friend Shared Function AnalyzeReadOnly(ByVal request As SilaFiscalYearClosingRequest) As VelratoFiscalYearClosingAnalysisResult
         Return AnalyzeCore(request, False)
     End Function
 
@@ -170,7 +170,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
     End Function
 
     Private Shared Function CanProceedWithAnalysis(ByVal request As SilaFiscalYearClosingRequest,
-                                                   ByVal analysis As SilaFiscalYearClosingAnalysisResult,
+                                                   ByVal analysis As VelratoFiscalYearClosingAnalysisResult,
                                                    ByRef message As String) As Boolean
         message = ""
         If analysis Is Nothing Then
@@ -202,7 +202,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
     End Function
 
     Public Shared Function ExecuteSameDatabaseClose(
-        ByVal request As SilaFiscalYearClosingRequest) As SilaFiscalYearClosingResult
+        ByVal request As SilaFiscalYearClosingRequest) As VelratoFiscalYearClosingResult
 
         ' This overwrites the mode on the caller's request object before analysis, so the checks
         ' run for the mode being executed.
@@ -215,7 +215,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             Return gated
         End If
         If Not SilaFinancialStatementsSchemaService.HasPermission("AllowSameDatabaseClose", Nothing) Then
-            Return SilaFiscalYearClosingResult.Fail("لا تملك صلاحية إقفال سنة داخل نفس قاعدة البيانات.", 0)
+            Return VelratoFiscalYearClosingResult.Fail("لا تملك صلاحية إقفال سنة داخل نفس قاعدة البيانات.", 0)
         End If
 
         Dim connectionString = ResolveConnection(request)
@@ -239,7 +239,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
                     UpdateActiveRegistry(
                         connectionString, analysis.NewPeriodFromDate, analysis.NewPeriodToDate, runId)
                     ' No opening journal is created in this mode, so OpeningQaidID is always 0.
-                    Return New SilaFiscalYearClosingResult() With {
+                    Return New VelratoFiscalYearClosingResult() With {
                         .Success = True,
                         .CanExecute = False,
                         .RunID = runId,
@@ -259,12 +259,12 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             End Using
         Catch ex As Exception
             If runId <> 0 Then TryMarkFailed(connectionString, runId, ex.Message)
-            Return SilaFiscalYearClosingResult.Fail(ex.Message, runId)
+            Return VelratoFiscalYearClosingResult.Fail(ex.Message, runId)
         End Try
     End Function
 
     Public Shared Function ExecuteSeparateDatabaseRollover(
-        ByVal request As SilaFiscalYearClosingRequest) As SilaFiscalYearClosingResult
+        ByVal request As SilaFiscalYearClosingRequest) As VelratoFiscalYearClosingResult
 
         ' This overwrites the mode on the caller's request object before analysis, so the checks
         ' and the suggested archive name match this mode.
@@ -277,7 +277,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             Return gated
         End If
         If Not SilaFinancialStatementsSchemaService.HasPermission("AllowFiscalYearRollover", Nothing) Then
-            Return SilaFiscalYearClosingResult.Fail(
+            Return VelratoFiscalYearClosingResult.Fail(
                 "لا تملك صلاحية ترحيل سنة وفتحها بقاعدة مستقلة.", 0)
         End If
 
@@ -429,7 +429,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             End Try
             UpdateActiveRegistry(
                 primaryConnectionString, analysis.NewPeriodFromDate, analysis.NewPeriodToDate, runId)
-            Return New SilaFiscalYearClosingResult() With {
+            Return New VelratoFiscalYearClosingResult() With {
                 .Success = True,
                 .RunID = runId,
                 .Status = SilaFiscalYearClosingRunStatus.Completed,
@@ -461,7 +461,7 @@ Partial Public NotInheritable Class SilaFiscalYearClosingService
             ' The run is marked failed only if a run id was assigned. The message tells the user
             ' the rollover can be resumed from the wizard.
             If runId <> 0 Then TryMarkFailed(primaryConnectionString, runId, ex.Message)
-            Return SilaFiscalYearClosingResult.Fail(
+            Return VelratoFiscalYearClosingResult.Fail(
                 "توقفت عملية الترحيل بأمان. لم تُسجل كمكتملة ويمكن استكمالها من المعالج." &
                 Environment.NewLine & ex.Message, runId)
         End Try

@@ -425,7 +425,7 @@ Friend NotInheritable Class SilaGridPrint
         link.ShowRibbonPreview(grid.LookAndFeel)
     End Sub
 
-    Public Shared Sub ShowPreview(grid As GridControl, info As SilaReportFrameInfo)
+    Public Shared Sub ShowPreview(grid As GridControl, info As VelratoReportFrameInfo)
         If grid Is Nothing Then Throw New ArgumentNullException(NameOf(grid))
         If info Is Nothing Then Throw New ArgumentNullException(NameOf(info))
         ShowInReportViewer(CreateFramedLink(grid, info), info.Title)
@@ -492,7 +492,7 @@ Friend NotInheritable Class SilaGridPrint
 #End Region
 
 #Region "إطار التقارير"
-    Friend Shared Function CreateOptInDetailLink(draw As Action(Of BrickGraphics), info As SilaReportFrameInfo) As PrintableComponentLink
+    Friend Shared Function CreateOptInDetailLink(draw As Action(Of BrickGraphics), info As VelratoReportFrameInfo) As PrintableComponentLink
         If info Is Nothing Then Throw New ArgumentNullException(NameOf(info))
         Dim ps As New PrintingSystem()
         Dim link As New PrintableComponentLink(ps)
@@ -508,7 +508,7 @@ Friend NotInheritable Class SilaGridPrint
         Return link
     End Function
 
-    Friend Shared Function CreateFramedLink(grid As GridControl, info As SilaReportFrameInfo) As PrintableComponentLink
+    Friend Shared Function CreateFramedLink(grid As GridControl, info As VelratoReportFrameInfo) As PrintableComponentLink
         If grid Is Nothing Then Throw New ArgumentNullException(NameOf(grid))
         If info Is Nothing Then Throw New ArgumentNullException(NameOf(info))
         ' When PrintedBy is blank, it falls back to UserCaption.

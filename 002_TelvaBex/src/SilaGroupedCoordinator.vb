@@ -12,14 +12,14 @@ Public NotInheritable Class SilaGroupedCoordinator
     Private ReadOnly _clocks As New Dictionary(Of String, ScopeClock)(StringComparer.Ordinal)
     Private ReadOnly _failures As New Dictionary(Of String, String)(StringComparer.Ordinal)
     Private ReadOnly _associations As New Dictionary(Of String, Boolean)(StringComparer.Ordinal)
-    Private ReadOnly _unpersistedDenials As New List(Of SilaGroupedResponse)()
-    Private _current As SilaGroupedContext
-    Private _lastResult As SilaGroupedStateResult
+    Private ReadOnly _unpersistedDenials As New List(Of VelratoGroupedResponse)()
+    Private _current As VelratoGroupedContext
+    Private _lastResult As VelratoGroupedStateResult
     Private _associationConfirmed As Boolean
     Private _replacementDepth As Integer
     Friend Shared ReadOnly FutureMarkRepairTolerance As TimeSpan = TimeSpan.FromMinutes(10)
 
-    Public Sub New(paths As SilaGroupedPaths, Optional utcClock As Func(Of DateTime) = Nothing,
+    Public Sub New(paths As VelratoGroupedPaths, Optional utcClock As Func(Of DateTime) = Nothing,
                    Optional elapsedClock As Func(Of TimeSpan) = Nothing)
         If paths Is Nothing Then Throw New ArgumentNullException("paths")
         _store = New SilaGroupedStateStore(paths)
@@ -29,7 +29,7 @@ Public NotInheritable Class SilaGroupedCoordinator
         _elapsed = If(elapsedClock, Function() watch.Elapsed)
     End Sub
 
-    Friend ReadOnly Property StoragePaths As SilaGroupedPaths
+    Friend ReadOnly Property StoragePaths As VelratoGroupedPaths
         Get
             Return _store.Paths
         End Get
@@ -77,7 +77,7 @@ Public NotInheritable Class SilaGroupedCoordinator
         End SyncLock
     End Function
 
-    Public ReadOnly Property Current As SilaGroupedContext
+    Public ReadOnly Property Current As VelratoGroupedContext
         Get
             SyncLock _gate
                 Return _current
@@ -85,7 +85,7 @@ Public NotInheritable Class SilaGroupedCoordinator
         End Get
     End Property
 
-    Public ReadOnly Property LastResult As SilaGroupedStateResult
+    Public ReadOnly Property LastResult As VelratoGroupedStateResult
         Get
             SyncLock _gate
                 Return _lastResult
@@ -95,7 +95,7 @@ Public NotInheritable Class SilaGroupedCoordinator
 
     Public Function SelectContext(registryKey As String, associationId As Guid, business As Guid,
                                   groupedRequired As Boolean, activationCode As String,
-                                  Optional agreement As Long = 0, Optional seat As Long = 0) As SilaGroupedContext
+                                  Optional agreement As Long = 0, Optional seat As Long = 0) As VelratoGroupedContext
         SyncLock _gate
             ' Epochs are process-wide because the counter is Shared, so contexts from different
             ' coordinators never share an epoch. Interlocked.Increment wraps on overflow, and the
@@ -104,7 +104,7 @@ Public NotInheritable Class SilaGroupedCoordinator
             If epoch <= 0 Then Throw New InvalidOperationException("Context epoch exhausted.")
             ' A new context starts with no observed reset and generation 0. BindKnownIdentity
             ' fills these from the index later.
-            _current = New SilaGroupedContext(_store.Paths, registryKey, associationId, business, groupedRequired, activationCode, agreement, seat, epoch, Guid.Empty, 0)
+            _current = New VelratoGroupedContext(_store.Paths, registryKey, associationId, business, groupedRequired, activationCode, agreement, seat, epoch, Guid.Empty, 0)
             'A live context may be minted with groupedRequired=False before
             'initData's org block is parsed. Initialization content is not
             'association proof; only an explicit replacement answer or a durable
@@ -115,18 +115,18 @@ Public NotInheritable Class SilaGroupedCoordinator
             ' decides confirmation unless groupedRequired already confirms it.
             If _associations.TryGetValue(AssociationKey(_current), confirmed) Then
                 _associationConfirmed = groupedRequired OrElse confirmed
-                _current = New SilaGroupedContext(_store.Paths, registryKey, associationId, business, True, activationCode, agreement, seat, epoch, Guid.Empty, 0)
+                _current = New VelratoGroupedContext(_store.Paths, registryKey, associationId, business, True, activationCode, agreement, seat, epoch, Guid.Empty, 0)
             End If
             _lastResult = Nothing
             Return _current
         End SyncLock
     End Function
 
-    Private Shared Function AssociationKey(context As SilaGroupedContext) As String
+    Private Shared Function AssociationKey(context As VelratoGroupedContext) As String
         Return context.AssociationId.ToString("N") & ":" & context.BusinessId.ToString("N") & ":" & context.ActivationCode
     End Function
 
-    Public Function SelectSavedContext(registryKey As String, associationId As Guid, business As Guid) As SilaGroupedSavedBindingResult
+    Public Function SelectSavedContext(registryKey As String, associationId As Guid, business As Guid) As VelratoGroupedSavedBindingResult
         SyncLock _gate
             _current = Nothing
             _lastResult = Nothing
@@ -143,11 +143,11 @@ Public NotInheritable Class SilaGroupedCoordinator
                 ' A pristine installation reports MissingBinding without touching storage, so
                 ' nothing is created while a password is being processed.
                 If Not Directory.Exists(_store.Paths.ApplicationDirectory) AndAlso Not File.Exists(_store.Paths.InitializationPath) Then _
-                    Return New SilaGroupedSavedBindingResult(SilaGroupedSavedBindingStatus.MissingBinding, Nothing)
+                    Return New VelratoGroupedSavedBindingResult(SilaGroupedSavedBindingStatus.MissingBinding, Nothing)
 
-                Return _store.IndexStore.ExecuteWithLock(Of SilaGroupedSavedBindingResult)(Function()
+                Return _store.IndexStore.ExecuteWithLock(Of VelratoGroupedSavedBindingResult)(Function()
                     Dim marks = _store.LoadIndex(False).Scopes.FindAll(Function(mark) mark.Business = business)
-                    If marks.Count = 0 Then Return New SilaGroupedSavedBindingResult(SilaGroupedSavedBindingStatus.MissingBinding, Nothing)
+                    If marks.Count = 0 Then Return New VelratoGroupedSavedBindingResult(SilaGroupedSavedBindingStatus.MissingBinding, Nothing)
 
                     ' The latest ServerUtc wins. On equal ServerUtc the higher Generation wins,
                     ' and because of ">=" the later candidate in list order wins a full tie.
@@ -164,7 +164,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                     ' SelectContext takes the gate again on the same thread, which Monitor allows.
                     ' It also resets LastResult and mints a new epoch.
                     Dim context = SelectContext(registryKey, associationId, business, True, selected.Code, selected.Agreement, selected.Seat)
-                    Return New SilaGroupedSavedBindingResult(SilaGroupedSavedBindingStatus.Bound, context)
+                    Return New VelratoGroupedSavedBindingResult(SilaGroupedSavedBindingStatus.Bound, context)
                 End Function)
             Catch ex As Exception
                 _current = Nothing
@@ -174,7 +174,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                     "error=" & ex.GetType().Name &
                     " hashNow=" & Path.GetFileName(_store.Paths.ApplicationDirectory) &
                     " folders=" & SilaGroupedRootResolver.StoredFolderCount(Path.GetDirectoryName(Path.GetDirectoryName(_store.Paths.ApplicationDirectory))).ToString())
-                Return New SilaGroupedSavedBindingResult(SilaGroupedSavedBindingStatus.StateUnavailable, Nothing)
+                Return New VelratoGroupedSavedBindingResult(SilaGroupedSavedBindingStatus.StateUnavailable, Nothing)
             End Try
         End SyncLock
     End Function
@@ -206,7 +206,7 @@ Public NotInheritable Class SilaGroupedCoordinator
         End SyncLock
     End Sub
 
-    Private Function LoadIndex(allowInitialize As Boolean, Optional explicitReplacement As Boolean = False) As SilaGroupedAuthorityIndex
+    Private Function LoadIndex(allowInitialize As Boolean, Optional explicitReplacement As Boolean = False) As VelratoGroupedAuthorityIndex
         Dim index = If(explicitReplacement, _store.LoadIndexForExplicitReplacement(), _store.LoadIndex(allowInitialize))
         ' Queued denials are merged and saved before the index is handed to any caller. The list
         ' is cleared only after SaveIndex returns, so a failed save keeps them queued for the next
@@ -232,18 +232,18 @@ Public NotInheritable Class SilaGroupedCoordinator
     ''' Paths are compared by reference, so a context built with an equal but separate paths object
     ''' is never current.
     ''' </summary>
-    Private Function IsCurrent(context As SilaGroupedContext) As Boolean
+    Private Function IsCurrent(context As VelratoGroupedContext) As Boolean
         Return context IsNot Nothing AndAlso _current IsNot Nothing AndAlso
                context.Epoch = _current.Epoch AndAlso context.RegistryKey = _current.RegistryKey AndAlso
                context.AssociationId = _current.AssociationId AndAlso context.BusinessId = _current.BusinessId AndAlso
                context.ActivationCode = _current.ActivationCode AndAlso context.Paths Is _current.Paths
     End Function
 
-    Private Shared Function Failure(status As String) As SilaGroupedStateResult
-        Return New SilaGroupedStateResult(status, False, Nothing, Nothing, DateTime.MinValue, False)
+    Private Shared Function Failure(status As String) As VelratoGroupedStateResult
+        Return New VelratoGroupedStateResult(status, False, Nothing, Nothing, DateTime.MinValue, False)
     End Function
 
-    Private Function Publish(result As SilaGroupedStateResult) As SilaGroupedStateResult
+    Private Function Publish(result As VelratoGroupedStateResult) As VelratoGroupedStateResult
         _lastResult = result
         Return result
     End Function
@@ -252,7 +252,7 @@ Public NotInheritable Class SilaGroupedCoordinator
     ''' There is one clock per snapshot path, created on first use. Its start anchor is the local
     ''' UTC and elapsed reading at that moment.
     ''' </summary>
-    Private Function ClockFor(context As SilaGroupedContext) As ScopeClock
+    Private Function ClockFor(context As VelratoGroupedContext) As ScopeClock
         Dim key = context.SnapshotPath
         Dim clock As ScopeClock = Nothing
         If Not _clocks.TryGetValue(key, clock) Then
@@ -272,7 +272,7 @@ Public NotInheritable Class SilaGroupedCoordinator
         Return value
     End Function
 
-    Private Function NowFor(context As SilaGroupedContext, observed As DateTime) As DateTime
+    Private Function NowFor(context As VelratoGroupedContext, observed As DateTime) As DateTime
         Dim clock = ClockFor(context)
         If clock.ServerUtc.HasValue Then
             Return LicenseRuntimePolicy.ResolveUtc(UtcNow(), clock.ServerUtc, NonnegativeElapsed(_elapsed() - clock.ServerElapsed), observed)
@@ -297,13 +297,13 @@ Public NotInheritable Class SilaGroupedCoordinator
     ''' "S|R:K". Device failures use the bare path, which resource commits and evaluation also
     ''' consult.
     ''' </summary>
-    Private Shared Function FailureKey(context As SilaGroupedContext, request As SilaGroupedRequest) As String
+    Private Shared Function FailureKey(context As VelratoGroupedContext, request As VelratoGroupedRequest) As String
         Return context.SnapshotPath & If(request.Operation = SilaGroupedOperation.ResourceLease,
             "|" & request.ResourceKind & ":" & request.ResourceKey, "")
     End Function
 
-    Public Function Commit(context As SilaGroupedContext, response As SilaGroupedResponse,
-                           Optional persistConfirmedAssociation As Action = Nothing) As SilaGroupedStateResult
+    Public Function Commit(context As VelratoGroupedContext, response As VelratoGroupedResponse,
+                           Optional persistConfirmedAssociation As Action = Nothing) As VelratoGroupedStateResult
         SyncLock _gate
             ' Stale callers get a result without Publish, so they can never overwrite LastResult
             ' belonging to the context that replaced theirs.
@@ -351,7 +351,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                     If request.Operation <> SilaGroupedOperation.Activate OrElse response.Outcome <> SilaGroupedOutcome.DeviceLease OrElse persistConfirmedAssociation Is Nothing Then Return Publish(Failure("EXPLICIT_ASSOCIATION_REQUIRED"))
                 End If
 
-                Return _store.IndexStore.ExecuteWithLock(Of SilaGroupedStateResult)(Function()
+                Return _store.IndexStore.ExecuteWithLock(Of VelratoGroupedStateResult)(Function()
                         ' The denial is queued before the index is loaded so that LoadIndex writes
                         ' it into the index and saves it. This holds even when the response is
                         ' rejected further down.
@@ -385,7 +385,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                             ' "ServerUtc <= BarrierUtc" cannot reject the replacement grant.
                             If allowCorruptRepair AndAlso reset IsNot Nothing Then
                                 index.Resets.Remove(reset)
-                                reset = New SilaGroupedResetTicket(reset.Request, response.ServerUtc.Value.AddSeconds(-1), reset.ResetId, False)
+                                reset = New VelratoGroupedResetTicket(reset.Request, response.ServerUtc.Value.AddSeconds(-1), reset.ResetId, False)
                                 index.Resets.Add(reset)
                             End If
                             If Not allowCorruptRepair AndAlso reset IsNot Nothing AndAlso
@@ -429,11 +429,11 @@ Public NotInheritable Class SilaGroupedCoordinator
                                 _associationConfirmed = True
                                 _associations(AssociationKey(_current)) = True
                             End If
-                            Dim snapshot = New SilaGroupedSnapshot() With {.Device = response, .ObservedUtc = trusted, .RecoveredResetId = If(reset Is Nothing, Guid.Empty, reset.ResetId)}
+                            Dim snapshot = New VelratoGroupedSnapshot() With {.Device = response, .ObservedUtc = trusted, .RecoveredResetId = If(reset Is Nothing, Guid.Empty, reset.ResetId)}
                             ' A pending reset completes here with the same id and barrier. The
                             ' snapshot records that id so later evaluation accepts the recovered
                             ' seat.
-                            If reset IsNot Nothing AndAlso reset.IsPending Then index.Resets.Remove(reset) : index.Resets.Add(New SilaGroupedResetTicket(reset.Request, reset.BarrierUtc, reset.ResetId, False))
+                            If reset IsNot Nothing AndAlso reset.IsPending Then index.Resets.Remove(reset) : index.Resets.Add(New VelratoGroupedResetTicket(reset.Request, reset.BarrierUtc, reset.ResetId, False))
                             ' A snapshot that is saved but not fully committed still yields
                             ' ACTIVE, with CleanupPending set.
                             Dim committed = _store.SaveSnapshot(_current, index, snapshot, request.Operation = SilaGroupedOperation.Activate)
@@ -453,7 +453,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                             ' must read Current again before their next Commit, Evaluate,
                             ' Checkpoint or BeginReset.
                             _current = WithObservedReset(_current, snapshot.RecoveredResetId, snapshot.DeviceGeneration)
-                            Return Publish(New SilaGroupedStateResult("ACTIVE", True, response, Nothing, trusted, True) With {.CleanupPending = Not committed})
+                            Return Publish(New VelratoGroupedStateResult("ACTIVE", True, response, Nothing, trusted, True) With {.CleanupPending = Not committed})
                         End If
                         ' Resource leases need a bound device generation (non-zero) that equals
                         ' the stored mark. Zero means the identity was never bound.
@@ -470,7 +470,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                         ' Any stored entry for the same kind and key is replaced, so each resource
                         ' keeps at most one lease in the snapshot.
                         snapshotState.Resources.Add(response) : snapshotState.ObservedUtc = effectiveNow : _store.SaveSnapshot(_current, index, snapshotState, False) : _failures.Remove(attemptKey)
-                        Return Publish(New SilaGroupedStateResult("ACTIVE_RESOURCE", True, snapshotState.Device, response, effectiveNow, False))
+                        Return Publish(New VelratoGroupedStateResult("ACTIVE_RESOURCE", True, snapshotState.Device, response, effectiveNow, False))
                     End Function)
             Catch ex As Exception
                 ' A failure on a context that has since gone stale is neither recorded nor
@@ -484,26 +484,26 @@ Public NotInheritable Class SilaGroupedCoordinator
         End SyncLock
     End Function
 
-    Private Shared Function Promote(context As SilaGroupedContext, response As SilaGroupedResponse) As SilaGroupedContext
-        Return New SilaGroupedContext(context.Paths, context.RegistryKey, context.AssociationId, context.BusinessId,
+    Private Shared Function Promote(context As VelratoGroupedContext, response As VelratoGroupedResponse) As VelratoGroupedContext
+        Return New VelratoGroupedContext(context.Paths, context.RegistryKey, context.AssociationId, context.BusinessId,
                                       True, context.ActivationCode, response.AgreementId, response.DeviceSeatId, context.Epoch,
                                       context.ObservedResetId, context.DeviceGeneration)
     End Function
 
-    Private Shared Function WithObservedReset(context As SilaGroupedContext, resetId As Guid,
-                                              Optional deviceGeneration As Long = -1) As SilaGroupedContext
+    Private Shared Function WithObservedReset(context As VelratoGroupedContext, resetId As Guid,
+                                              Optional deviceGeneration As Long = -1) As VelratoGroupedContext
         Dim epoch = Threading.Interlocked.Increment(_nextEpoch)
         If epoch <= 0 Then Throw New InvalidOperationException("Context epoch exhausted.")
-        Return New SilaGroupedContext(context.Paths, context.RegistryKey, context.AssociationId, context.BusinessId,
+        Return New VelratoGroupedContext(context.Paths, context.RegistryKey, context.AssociationId, context.BusinessId,
             context.GroupedRequired, context.ActivationCode, context.AgreementId, context.DeviceSeatId, epoch, resetId,
             If(deviceGeneration < 0, context.DeviceGeneration, deviceGeneration))
     End Function
 
-    Private Sub ObservePending(pending As SilaGroupedResetTicket)
+    Private Sub ObservePending(pending As VelratoGroupedResetTicket)
         If _current.ObservedResetId <> pending.ResetId Then _current = WithObservedReset(_current, pending.ResetId)
     End Sub
 
-    Public Function Evaluate(context As SilaGroupedContext, Optional request As SilaGroupedRequest = Nothing) As SilaGroupedStateResult
+    Public Function Evaluate(context As VelratoGroupedContext, Optional request As VelratoGroupedRequest = Nothing) As VelratoGroupedStateResult
         SyncLock _gate
             If Not IsCurrent(context) Then Return Failure("STALE_CONTEXT")
             Try
@@ -534,14 +534,14 @@ Public NotInheritable Class SilaGroupedCoordinator
                 Throw New InvalidDataException("Persisted scoped identity mismatch.")
             End If
             ' The epoch is kept, so binding does not invalidate the context the caller holds.
-            _current = New SilaGroupedContext(_current.Paths, _current.RegistryKey, _current.AssociationId,
+            _current = New VelratoGroupedContext(_current.Paths, _current.RegistryKey, _current.AssociationId,
                                               _current.BusinessId, True, _current.ActivationCode, mark.Agreement,
                                               mark.Seat, _current.Epoch, mark.RecoveredResetId, mark.DeviceGeneration)
             Return True
         End Function)
     End Sub
 
-    Private Shared Function MatchesRequest(context As SilaGroupedContext, request As SilaGroupedRequest) As Boolean
+    Private Shared Function MatchesRequest(context As VelratoGroupedContext, request As VelratoGroupedRequest) As Boolean
         Return request.Epoch = context.Epoch AndAlso request.AppCode = context.Paths.AppCode AndAlso
                request.DeviceFingerprint = context.Paths.DeviceFingerprint AndAlso
                request.BusinessId = context.BusinessId AndAlso request.ActivationCode = context.ActivationCode AndAlso
@@ -562,10 +562,10 @@ Public NotInheritable Class SilaGroupedCoordinator
         End Select
     End Function
 
-    Private Function EvaluateCore(context As SilaGroupedContext, request As SilaGroupedRequest) As SilaGroupedStateResult
+    Private Function EvaluateCore(context As VelratoGroupedContext, request As VelratoGroupedRequest) As VelratoGroupedStateResult
         If Not context.GroupedRequired Then Return Failure("LEGACY_CONTEXT")
         If Not _associationConfirmed Then Return Failure("EXPLICIT_ASSOCIATION_REQUIRED")
-        Return _store.IndexStore.ExecuteWithLock(Of SilaGroupedStateResult)(Function()
+        Return _store.IndexStore.ExecuteWithLock(Of VelratoGroupedStateResult)(Function()
                 Dim index = LoadIndex(False), mark = index.Find(context.BusinessId, context.ActivationCode)
                 If mark Is Nothing Then Return Failure("MISSING_SCOPE")
                 Dim reset = index.ResetFor(mark.Agreement, mark.Seat)
@@ -586,16 +586,16 @@ Public NotInheritable Class SilaGroupedCoordinator
                 If context.DeviceGeneration <> snapshot.DeviceGeneration Then _current = WithObservedReset(_current, _current.ObservedResetId, snapshot.DeviceGeneration) : Return Failure("DEVICE_REVISION_CHANGED")
                 Dim effectiveNow = NowFor(context, mark.ObservedUtc)
                 If effectiveNow < mark.ObservedUtc Then Return Failure("CLOCK_ROLLBACK")
-                Dim usable = SilaGroupedPolicy.IsDeviceLeaseUsable(snapshot.Device, request, effectiveNow, index.Denials), resource As SilaGroupedResponse = Nothing
+                Dim usable = SilaGroupedPolicy.IsDeviceLeaseUsable(snapshot.Device, request, effectiveNow, index.Denials), resource As VelratoGroupedResponse = Nothing
                 If request.Operation = SilaGroupedOperation.ResourceLease Then
                     resource = snapshot.Resources.Find(Function(x) x.Request.ResourceKind = request.ResourceKind AndAlso x.Request.ResourceKey = request.ResourceKey)
                     usable = usable AndAlso SilaGroupedPolicy.IsResourceLeaseUsable(resource, snapshot.Device, request, effectiveNow, index.Denials)
                 End If
-                Return New SilaGroupedStateResult(If(usable, "ACTIVE", "AUTHORITY_OR_LEASE_DENIED"), usable, snapshot.Device, resource, effectiveNow, False)
+                Return New VelratoGroupedStateResult(If(usable, "ACTIVE", "AUTHORITY_OR_LEASE_DENIED"), usable, snapshot.Device, resource, effectiveNow, False)
             End Function)
     End Function
 
-    Public Function Checkpoint(context As SilaGroupedContext) As SilaGroupedStateResult
+    Public Function Checkpoint(context As VelratoGroupedContext) As VelratoGroupedStateResult
         SyncLock _gate
             If Not IsCurrent(context) Then Return Failure("STALE_CONTEXT")
             Try
@@ -603,7 +603,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                 BindKnownIdentity()
                 ' Checkpoint only raises the stored observed time, never lowers it. This makes the
                 ' high-water mark follow trusted time for later rollback checks.
-                Return _store.IndexStore.ExecuteWithLock(Of SilaGroupedStateResult)(Function()
+                Return _store.IndexStore.ExecuteWithLock(Of VelratoGroupedStateResult)(Function()
                         Dim status = EvaluateCore(_current, _current.CreateRequest(SilaGroupedOperation.DeviceLease, Nothing, Nothing, 0))
                         If Not status.Allowed Then Return Publish(status)
                         Dim index = LoadIndex(False, False), mark = index.Find(context.BusinessId, context.ActivationCode)
@@ -619,13 +619,13 @@ Public NotInheritable Class SilaGroupedCoordinator
         End SyncLock
     End Function
 
-    Public Function BeginReset(context As SilaGroupedContext) As SilaGroupedResetTicket
+    Public Function BeginReset(context As VelratoGroupedContext) As VelratoGroupedResetTicket
         SyncLock _gate
             ' Stale or legacy contexts get Nothing instead of an exception. BindKnownIdentity and
             ' storage errors still propagate.
             If Not IsCurrent(context) OrElse Not _current.GroupedRequired Then Return Nothing
             BindKnownIdentity()
-            Return _store.IndexStore.ExecuteWithLock(Of SilaGroupedResetTicket)(Function()
+            Return _store.IndexStore.ExecuteWithLock(Of VelratoGroupedResetTicket)(Function()
                     Dim index = LoadIndex(False, False), mark = index.Find(context.BusinessId, context.ActivationCode)
                     If mark Is Nothing OrElse mark.Agreement <> _current.AgreementId OrElse mark.Seat <> _current.DeviceSeatId Then _
                         Throw New InvalidDataException("Reset requires exact persisted device identity.")
@@ -640,7 +640,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                         If denial.AgreementId = mark.Agreement AndAlso denial.DeviceSeatId = mark.Seat AndAlso denial.ServerUtc.Value > barrier Then barrier = denial.ServerUtc.Value
                     Next
                     If existing IsNot Nothing Then index.Resets.Remove(existing)
-                    existing = New SilaGroupedResetTicket(_current.CreateRequest(SilaGroupedOperation.StopDevice, Nothing, Nothing, 0), barrier, Guid.NewGuid(), True)
+                    existing = New VelratoGroupedResetTicket(_current.CreateRequest(SilaGroupedOperation.StopDevice, Nothing, Nothing, 0), barrier, Guid.NewGuid(), True)
                     index.Resets.Add(existing)
                     ' The pending ticket is saved before the seat is purged. If the purge fails,
                     ' the reset is still recorded as pending.
@@ -648,7 +648,7 @@ Public NotInheritable Class SilaGroupedCoordinator
                     _store.PurgeSeat(index, mark.Agreement, mark.Seat)
                     ' The returned ticket carries a request built from the new context with the
                     ' new epoch, not the request stored in the index.
-                    Return New SilaGroupedResetTicket(_current.CreateRequest(SilaGroupedOperation.StopDevice, Nothing, Nothing, 0), existing.BarrierUtc, existing.ResetId, True)
+                    Return New VelratoGroupedResetTicket(_current.CreateRequest(SilaGroupedOperation.StopDevice, Nothing, Nothing, 0), existing.BarrierUtc, existing.ResetId, True)
                 End Function)
         End SyncLock
     End Function

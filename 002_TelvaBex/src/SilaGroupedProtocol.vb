@@ -8,7 +8,7 @@ Public NotInheritable Class SilaGroupedProtocol
     Private Sub New()
     End Sub
 
-    Public Shared Function Parse(data As DataSet, request As SilaGroupedRequest, authenticatedTransport As Boolean) As SilaGroupedResponse
+    Public Shared Function Parse(data As DataSet, request As VelratoGroupedRequest, authenticatedTransport As Boolean) As VelratoGroupedResponse
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
         ' An answer from an unauthenticated channel is never read, whatever it contains.
         If Not authenticatedTransport Then Return Failure(request, SilaGroupedOutcome.InvalidResponse)
@@ -66,7 +66,7 @@ Public NotInheritable Class SilaGroupedProtocol
                resultCode = DeviceHasOtherCode OrElse resultCode.StartsWith("CODE_BOUND_ELSEWHERE|", StringComparison.Ordinal)
     End Function
 
-    Friend Shared Function Failure(request As SilaGroupedRequest, outcome As SilaGroupedOutcome, Optional resultCode As String = Nothing) As SilaGroupedResponse
+    Friend Shared Function Failure(request As VelratoGroupedRequest, outcome As SilaGroupedOutcome, Optional resultCode As String = Nothing) As VelratoGroupedResponse
         If outcome <> SilaGroupedOutcome.TransportUnavailable AndAlso outcome <> SilaGroupedOutcome.ServerRejected AndAlso outcome <> SilaGroupedOutcome.InvalidResponse Then Throw New ArgumentException("Not a failure outcome.")
         ' A result code is allowed only with ServerRejected, and only if it is a specific
         ' rejection or a replacement refusal on an Activate that carries a ReplacementRequestId.
@@ -76,10 +76,10 @@ Public NotInheritable Class SilaGroupedProtocol
              Not (request.Operation = SilaGroupedOperation.Activate AndAlso request.ReplacementRequestId <> Guid.Empty AndAlso
                   IsReplacementRefusal(resultCode)))) Then Throw New ArgumentException("Only a server rejection may carry a specific result code.")
         ' The result code defaults to the outcome name, for example "InvalidResponse".
-        Return New SilaGroupedResponse(request, outcome, If(resultCode, outcome.ToString()), SilaGroupedDenialScope.None, 0L, 0L, 0L, Nothing, Nothing, Nothing, Nothing, Nothing)
+        Return New VelratoGroupedResponse(request, outcome, If(resultCode, outcome.ToString()), SilaGroupedDenialScope.None, 0L, 0L, 0L, Nothing, Nothing, Nothing, Nothing, Nothing)
     End Function
 
-    Private Shared Function ParseCore(data As DataSet, request As SilaGroupedRequest) As SilaGroupedResponse
+    Private Shared Function ParseCore(data As DataSet, request As VelratoGroupedRequest) As VelratoGroupedResponse
         Need(data IsNot Nothing AndAlso data.Tables.Count > 0, "Missing result.")
         ' There must be exactly one header row; zero or several are rejected.
         Need(data.Tables(0).Rows.Count = 1, "Ambiguous header.")
@@ -116,7 +116,7 @@ Public NotInheritable Class SilaGroupedProtocol
         If resource Then
             ' A resource lease comes without a feature table and lasts at most 90 days.
             Need(data.Tables.Count = 1 AndAlso leaseUntil <= serverUtc.AddDays(90), "Malformed resource lease.")
-            Return New SilaGroupedResponse(request, SilaGroupedOutcome.ResourceLease, code, SilaGroupedDenialScope.None, agreement, request.ExpectedDeviceSeatId, seat, serverUtc, Nothing, leaseUntil, Nothing, Nothing)
+            Return New VelratoGroupedResponse(request, SilaGroupedOutcome.ResourceLease, code, SilaGroupedDenialScope.None, agreement, request.ExpectedDeviceSeatId, seat, serverUtc, Nothing, leaseUntil, Nothing, Nothing)
         End If
         Need(data.Tables.Count = 2, "Missing scoped feature result.")
         Need(Text(row, "LicenseKind") = "Subscription" AndAlso Text(row, "LicenseStatus") = "Active" AndAlso Text(row, "DecisionClass") = "ACTIVE", "Invalid active status.")
@@ -146,15 +146,15 @@ Public NotInheritable Class SilaGroupedProtocol
                                                 Text(row, "EntitlementsPipe", True), NullableText(row, "EffectiveDisplayName"), features,
                                                 If(row.Table.Columns.Contains("BillingStartsAtUtc") AndAlso Not row.IsNull("BillingStartsAtUtc"), Utc(row, "BillingStartsAtUtc"), New Nullable(Of DateTime)()),
                                                 row.Table.Columns.Contains("AllowEarlyActivation") AndAlso Not row.IsNull("AllowEarlyActivation") AndAlso Convert.ToBoolean(row("AllowEarlyActivation")))
-        Return New SilaGroupedResponse(request, SilaGroupedOutcome.DeviceLease, code, SilaGroupedDenialScope.None, agreement, seat, 0L, serverUtc, Nothing, leaseUntil, terms, Nothing)
+        Return New VelratoGroupedResponse(request, SilaGroupedOutcome.DeviceLease, code, SilaGroupedDenialScope.None, agreement, seat, 0L, serverUtc, Nothing, leaseUntil, terms, Nothing)
     End Function
 
-    Private Shared Function ParseDiscovery(data As DataSet, request As SilaGroupedRequest, code As String) As SilaGroupedResponse
+    Private Shared Function ParseDiscovery(data As DataSet, request As VelratoGroupedRequest, code As String) As VelratoGroupedResponse
         If code = "UNGROUPED" Then
             ' UNGROUPED is accepted only when no agreement is expected, so an identity already
             ' known as grouped cannot fall back.
             Need(data.Tables.Count = 1 AndAlso request.ExpectedAgreementId = 0, "Known grouped identity cannot downgrade.")
-            Return New SilaGroupedResponse(request, SilaGroupedOutcome.Ungrouped, code, SilaGroupedDenialScope.None, 0L, 0L, 0L, Nothing, Nothing, Nothing, Nothing, Nothing)
+            Return New VelratoGroupedResponse(request, SilaGroupedOutcome.Ungrouped, code, SilaGroupedDenialScope.None, 0L, 0L, 0L, Nothing, Nothing, Nothing, Nothing, Nothing)
         End If
         Need(code = "GROUPED" AndAlso data.Tables.Count = 2, "Malformed discovery.")
         Dim businesses As New List(Of SilaGroupedBusiness)
@@ -166,10 +166,10 @@ Public NotInheritable Class SilaGroupedProtocol
         Next
         ' An empty business table is an error, not an empty group.
         Need(businesses.Count > 0, "Grouped discovery has no permitted business.")
-        Return New SilaGroupedResponse(request, SilaGroupedOutcome.Grouped, code, SilaGroupedDenialScope.None, 0L, 0L, 0L, Nothing, Nothing, Nothing, Nothing, businesses)
+        Return New VelratoGroupedResponse(request, SilaGroupedOutcome.Grouped, code, SilaGroupedDenialScope.None, 0L, 0L, 0L, Nothing, Nothing, Nothing, Nothing, businesses)
     End Function
 
-    Private Shared Function ParseDenial(data As DataSet, request As SilaGroupedRequest, row As DataRow, code As String, agreement As Long, deviceSeat As Long, server As DateTime) As SilaGroupedResponse
+    Private Shared Function ParseDenial(data As DataSet, request As VelratoGroupedRequest, row As DataRow, code As String, agreement As Long, deviceSeat As Long, server As DateTime) As VelratoGroupedResponse
         Dim decision = Utc(row, "DecisionUtc")
         Need(decision <= server, "Authority decision is later than server time.")
         Dim scope As SilaGroupedDenialScope
@@ -195,7 +195,7 @@ Public NotInheritable Class SilaGroupedProtocol
             ' Any other denial must carry an empty feature table and no lease.
             Need(data.Tables.Count = 2 AndAlso data.Tables(1).Rows.Count = 0 AndAlso IsNull(row, "LeaseUntilUtc"), "Denial granted a lease or features.")
         End If
-        Return New SilaGroupedResponse(request, SilaGroupedOutcome.Denied, code, scope, agreement, deviceSeat, 0L, server, decision, Nothing, Nothing, Nothing)
+        Return New VelratoGroupedResponse(request, SilaGroupedOutcome.Denied, code, scope, agreement, deviceSeat, 0L, server, decision, Nothing, Nothing, Nothing)
     End Function
 
     Private Shared Sub Need(condition As Boolean, message As String)

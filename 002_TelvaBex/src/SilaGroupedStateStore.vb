@@ -3,9 +3,9 @@ Imports System.IO
 Imports System.Threading
 
 Friend NotInheritable Class SilaGroupedStateStore
-    Friend ReadOnly Paths As SilaGroupedPaths
+    Friend ReadOnly Paths As VelratoGroupedPaths
     Friend ReadOnly IndexStore As SilaActivationDurableFileStore
-    Friend Sub New(ByVal groupedPaths As SilaGroupedPaths)
+    Friend Sub New(ByVal groupedPaths As VelratoGroupedPaths)
         Me.Paths = groupedPaths : IndexStore = New SilaActivationDurableFileStore(groupedPaths.IndexPath, Nothing)
     End Sub
     ''' <summary>
@@ -24,7 +24,7 @@ Friend NotInheritable Class SilaGroupedStateStore
             End Try
         Loop
     End Function
-    Friend Function LoadIndex(ByVal allowInitialize As Boolean) As SilaGroupedAuthorityIndex
+    Friend Function LoadIndex(ByVal allowInitialize As Boolean) As VelratoGroupedAuthorityIndex
         If Not File.Exists(Paths.InitializationPath) Then
             ' A missing journal is allowed only on true first use: initialization permitted and no
             ' application directory yet.
@@ -41,7 +41,7 @@ Friend NotInheritable Class SilaGroupedStateStore
             ' an interrupted bootstrap.
             If fileName <> "authority.data" AndAlso fileName <> "authority.data.lkg" AndAlso (Not fileName.StartsWith("authority.data.", StringComparison.Ordinal) OrElse Not fileName.EndsWith(".tmp", StringComparison.Ordinal)) Then Throw New InvalidDataException("Interrupted initialization contains non-bootstrap artifacts.")
         Next
-        Dim index As SilaGroupedAuthorityIndex
+        Dim index As VelratoGroupedAuthorityIndex
         If File.Exists(Paths.IndexPath) Then
             index = DecodeIndex(ReadAllBytesWithTransientRetry(Paths.IndexPath))
             ' An existing index during stage 1 is accepted only if it is empty with generation 1,
@@ -49,7 +49,7 @@ Friend NotInheritable Class SilaGroupedStateStore
             ' overwritten here.
             If index.Generation <> 1 OrElse index.Denials.Count <> 0 OrElse index.Scopes.Count <> 0 OrElse index.Resets.Count <> 0 Then Throw New InvalidDataException("Initializing journal cannot replace established authority.")
         Else
-            index = New SilaGroupedAuthorityIndex() : SaveIndexCore(index)
+            index = New VelratoGroupedAuthorityIndex() : SaveIndexCore(index)
         End If
         ' Stage 2 is written only after the index is saved. A stop between the two leaves stage 1
         ' with an empty index, which the check above accepts on the next attempt.
@@ -61,10 +61,10 @@ Friend NotInheritable Class SilaGroupedStateStore
     ''' GUID-named recovery folder without overwriting. Then the still-decodable index, or an empty
     ''' one, is saved and stage 2 is marked.
     ''' </summary>
-    Friend Function LoadIndexForExplicitReplacement() As SilaGroupedAuthorityIndex
+    Friend Function LoadIndexForExplicitReplacement() As VelratoGroupedAuthorityIndex
         Try : Return LoadIndex(True)
         Catch ex As Exception When TypeOf ex Is InvalidDataException OrElse TypeOf ex Is FileNotFoundException OrElse TypeOf ex Is DirectoryNotFoundException OrElse TypeOf ex Is CryptographicException
-            Dim recovered As SilaGroupedAuthorityIndex = Nothing
+            Dim recovered As VelratoGroupedAuthorityIndex = Nothing
             ' Decode errors of other types, and read errors, still propagate from here.
             If File.Exists(Paths.IndexPath) Then
                 Try : recovered = DecodeIndex(ReadAllBytesWithTransientRetry(Paths.IndexPath))
@@ -75,7 +75,7 @@ Friend NotInheritable Class SilaGroupedStateStore
             For Each item In New String() {Paths.IndexPath, Paths.InitializationPath}
                 If File.Exists(item) Then File.Copy(item, Path.Combine(recoveryFolder, Path.GetFileName(item)), False)
             Next
-            If recovered Is Nothing Then recovered = New SilaGroupedAuthorityIndex()
+            If recovered Is Nothing Then recovered = New VelratoGroupedAuthorityIndex()
             SaveIndexCore(recovered) : WriteInitializationStage(2) : Return recovered
         End Try
     End Function
@@ -96,12 +96,12 @@ Friend NotInheritable Class SilaGroupedStateStore
         Dim store As New SilaActivationDurableFileStore(Paths.InitializationPath, Nothing)
         store.SaveAndVerify(SilaGroupedPersistence.Protect(Paths, "initialization", Sub(w) w.Write(stage)))
     End Sub
-    Friend Sub SaveIndex(ByVal index As SilaGroupedAuthorityIndex)
+    Friend Sub SaveIndex(ByVal index As VelratoGroupedAuthorityIndex)
         ' Only bootstrap and recovery write the index through SaveIndexCore before stage 2.
         If ReadInitializationStage() <> 2 Then Throw New InvalidDataException("Authority cannot precede established initialization.")
         SaveIndexCore(index)
     End Sub
-    Private Sub SaveIndexCore(ByVal index As SilaGroupedAuthorityIndex)
+    Private Sub SaveIndexCore(ByVal index As VelratoGroupedAuthorityIndex)
         ' The caller's index object has its generation raised even if the write that follows
         ' fails.
         index.Generation = checkedIncrement(index.Generation)
@@ -123,28 +123,28 @@ Friend NotInheritable Class SilaGroupedStateStore
     ''' Field order must match DecodeIndex exactly. GUIDs are written as "D" strings and read back
     ''' with Guid.Parse.
     ''' </summary>
-    Private Sub WriteIndex(ByVal w As BinaryWriter, ByVal index As SilaGroupedAuthorityIndex)
+    Private Sub WriteIndex(ByVal w As BinaryWriter, ByVal index As VelratoGroupedAuthorityIndex)
         w.Write(index.Generation) : w.Write(index.Denials.Count) : For Each item In index.Denials : SilaGroupedPersistence.WriteResponse(w, item) : Next
         w.Write(index.Scopes.Count)
         For Each scope In index.Scopes : w.Write(scope.Business.ToString("D")) : w.Write(scope.Code) : w.Write(scope.Agreement) : w.Write(scope.Seat) : w.Write(scope.Generation) : w.Write(scope.DeviceGeneration) : w.Write(scope.RecoveredResetId.ToString("D")) : w.Write(scope.Digest) : SilaGroupedPersistence.WriteUtc(w, scope.ObservedUtc) : SilaGroupedPersistence.WriteUtc(w, scope.ServerUtc) : w.Write(scope.AgreementVersion) : w.Write(scope.ProfileVersion) : w.Write(scope.ActivityCode) : Next
         w.Write(index.Resets.Count)
         For Each ticket In index.Resets : SilaGroupedPersistence.WriteRequest(w, ticket.Request) : w.Write(ticket.ResetId.ToString("D")) : SilaGroupedPersistence.WriteUtc(w, ticket.BarrierUtc) : w.Write(ticket.IsPending) : Next
     End Sub
-    Private Function DecodeIndex(ByVal bytes As Byte()) As SilaGroupedAuthorityIndex
-        Return SilaGroupedPersistence.Unprotect(Of SilaGroupedAuthorityIndex)(Paths, "authority", bytes, Function(r)
-            Dim index As New SilaGroupedAuthorityIndex() With {.Generation = r.ReadInt64()}
+    Private Function DecodeIndex(ByVal bytes As Byte()) As VelratoGroupedAuthorityIndex
+        Return SilaGroupedPersistence.Unprotect(Of VelratoGroupedAuthorityIndex)(Paths, "authority", bytes, Function(r)
+            Dim index As New VelratoGroupedAuthorityIndex() With {.Generation = r.ReadInt64()}
             If index.Generation <= 0 Then Throw New InvalidDataException("Invalid index generation.")
             For i = 1 To SilaGroupedPersistence.Count(r)
                 Dim item = SilaGroupedPersistence.ReadResponse(r) : ValidateRequest(item.Request) : If item.Outcome <> SilaGroupedOutcome.Denied Then Throw New InvalidDataException("Invalid authority entry.")
                 index.Denials.Add(item)
             Next
             For i = 1 To SilaGroupedPersistence.Count(r)
-                Dim value = New SilaGroupedWatermark() With {.Business = Guid.Parse(r.ReadString()), .Code = r.ReadString(), .Agreement = r.ReadInt64(), .Seat = r.ReadInt64(), .Generation = r.ReadInt64(), .DeviceGeneration = r.ReadInt64(), .RecoveredResetId = Guid.Parse(r.ReadString()), .Digest = r.ReadString(), .ObservedUtc = SilaGroupedPersistence.ReadUtc(r), .ServerUtc = SilaGroupedPersistence.ReadUtc(r), .AgreementVersion = r.ReadInt32(), .ProfileVersion = r.ReadInt32(), .ActivityCode = r.ReadString()}
+                Dim value = New VelratoGroupedWatermark() With {.Business = Guid.Parse(r.ReadString()), .Code = r.ReadString(), .Agreement = r.ReadInt64(), .Seat = r.ReadInt64(), .Generation = r.ReadInt64(), .DeviceGeneration = r.ReadInt64(), .RecoveredResetId = Guid.Parse(r.ReadString()), .Digest = r.ReadString(), .ObservedUtc = SilaGroupedPersistence.ReadUtc(r), .ServerUtc = SilaGroupedPersistence.ReadUtc(r), .AgreementVersion = r.ReadInt32(), .ProfileVersion = r.ReadInt32(), .ActivityCode = r.ReadString()}
                 ' A scope is rejected if its code changes when rebuilt through a request, or its
                 ' device generation is above its generation. It is also rejected if its digest is
                 ' not 64 uppercase hex digits, its server time is after its observed time or not
                 ' whole seconds, or its business and code pair is already present.
-                If New SilaGroupedRequest(SilaGroupedOperation.DeviceLease, Paths.AppCode, value.Code, Paths.DeviceFingerprint, value.Business, 1, value.Agreement, value.Seat, Nothing, Nothing, 0, Guid.Empty, Nothing).ActivationCode <> value.Code OrElse value.Generation <= 0 OrElse value.DeviceGeneration <= 0 OrElse value.DeviceGeneration > value.Generation OrElse Not IsDigest(value.Digest) OrElse value.ObservedUtc < value.ServerUtc OrElse value.ServerUtc.Ticks Mod TimeSpan.TicksPerSecond <> 0 OrElse value.AgreementVersion <= 0 OrElse value.ProfileVersion <= 0 OrElse String.IsNullOrWhiteSpace(value.ActivityCode) OrElse index.Find(value.Business, value.Code) IsNot Nothing Then Throw New InvalidDataException("Invalid scope high-water.")
+                If New VelratoGroupedRequest(SilaGroupedOperation.DeviceLease, Paths.AppCode, value.Code, Paths.DeviceFingerprint, value.Business, 1, value.Agreement, value.Seat, Nothing, Nothing, 0, Guid.Empty, Nothing).ActivationCode <> value.Code OrElse value.Generation <= 0 OrElse value.DeviceGeneration <= 0 OrElse value.DeviceGeneration > value.Generation OrElse Not IsDigest(value.Digest) OrElse value.ObservedUtc < value.ServerUtc OrElse value.ServerUtc.Ticks Mod TimeSpan.TicksPerSecond <> 0 OrElse value.AgreementVersion <= 0 OrElse value.ProfileVersion <= 0 OrElse String.IsNullOrWhiteSpace(value.ActivityCode) OrElse index.Find(value.Business, value.Code) IsNot Nothing Then Throw New InvalidDataException("Invalid scope high-water.")
                 index.Scopes.Add(value)
             Next
             For i = 1 To SilaGroupedPersistence.Count(r)
@@ -154,7 +154,7 @@ Friend NotInheritable Class SilaGroupedStateStore
                 ' seat. It must also match the current scope for its business and code, so resets
                 ' are read after scopes.
                 If request.Operation <> SilaGroupedOperation.StopDevice OrElse index.ResetFor(request.ExpectedAgreementId, request.ExpectedDeviceSeatId) IsNot Nothing OrElse active Is Nothing OrElse active.Agreement <> request.ExpectedAgreementId OrElse active.Seat <> request.ExpectedDeviceSeatId Then Throw New InvalidDataException("Invalid reset history.")
-                index.Resets.Add(New SilaGroupedResetTicket(request, barrier, resetId, pending))
+                index.Resets.Add(New VelratoGroupedResetTicket(request, barrier, resetId, pending))
             Next
             For Each ticket In index.Resets
                 ' A reset that is no longer pending must be matched by a scope on the same
@@ -178,25 +178,25 @@ Friend NotInheritable Class SilaGroupedStateStore
     ''' <summary>
     ''' Every stored request must belong to this application and device fingerprint.
     ''' </summary>
-    Private Sub ValidateRequest(ByVal request As SilaGroupedRequest)
+    Private Sub ValidateRequest(ByVal request As VelratoGroupedRequest)
         If request.AppCode <> Paths.AppCode OrElse request.DeviceFingerprint <> Paths.DeviceFingerprint Then Throw New InvalidDataException("Index identity mismatch.")
     End Sub
-    Friend Function LoadSnapshot(ByVal context As SilaGroupedContext, ByVal mark As SilaGroupedWatermark) As SilaGroupedSnapshot
+    Friend Function LoadSnapshot(ByVal context As VelratoGroupedContext, ByVal mark As VelratoGroupedWatermark) As VelratoGroupedSnapshot
         If mark Is Nothing Then Return Nothing
         Dim migrated As Boolean = False
         Dim bytes = New SilaActivationDurableFileStore(context.SnapshotPath, Nothing).LoadWithLegacyMigration(Function(item) ValidSnapshot(item, context, mark), Function(item) DecodeSnapshot(item, context).Generation, Nothing, Nothing, migrated)
         If bytes Is Nothing Then Return Nothing
         Return DecodeSnapshot(bytes, context)
     End Function
-    Private Function ValidSnapshot(ByVal bytes As Byte(), ByVal context As SilaGroupedContext, ByVal mark As SilaGroupedWatermark) As Boolean
+    Private Function ValidSnapshot(ByVal bytes As Byte(), ByVal context As VelratoGroupedContext, ByVal mark As VelratoGroupedWatermark) As Boolean
         Dim state = DecodeSnapshot(bytes, context)
         ' The digest binds the file to the exact bytes recorded in the index. The snapshot's
         ' observed time may be earlier than the watermark's but not later.
         Return Digest(bytes) = mark.Digest AndAlso state.Generation = mark.Generation AndAlso state.DeviceGeneration = mark.DeviceGeneration AndAlso state.RecoveredResetId = mark.RecoveredResetId AndAlso state.ObservedUtc <= mark.ObservedUtc AndAlso state.Device.AgreementId = mark.Agreement AndAlso state.Device.DeviceSeatId = mark.Seat AndAlso state.Device.ServerUtc.Value = mark.ServerUtc AndAlso state.Device.DeviceTerms.AgreementVersion = mark.AgreementVersion AndAlso state.Device.DeviceTerms.ProfileVersion = mark.ProfileVersion AndAlso state.Device.DeviceTerms.ActivityCode = mark.ActivityCode
     End Function
-    Private Function DecodeSnapshot(ByVal bytes As Byte(), ByVal context As SilaGroupedContext) As SilaGroupedSnapshot
-        Return SilaGroupedPersistence.Unprotect(Of SilaGroupedSnapshot)(Paths, "scope", bytes, Function(r)
-            Dim value = New SilaGroupedSnapshot() With {.Generation = r.ReadInt64(), .DeviceGeneration = r.ReadInt64(), .RecoveredResetId = Guid.Parse(r.ReadString()), .ObservedUtc = SilaGroupedPersistence.ReadUtc(r), .Device = SilaGroupedPersistence.ReadResponse(r)} : ValidateRequest(value.Device.Request)
+    Private Function DecodeSnapshot(ByVal bytes As Byte(), ByVal context As VelratoGroupedContext) As VelratoGroupedSnapshot
+        Return SilaGroupedPersistence.Unprotect(Of VelratoGroupedSnapshot)(Paths, "scope", bytes, Function(r)
+            Dim value = New VelratoGroupedSnapshot() With {.Generation = r.ReadInt64(), .DeviceGeneration = r.ReadInt64(), .RecoveredResetId = Guid.Parse(r.ReadString()), .ObservedUtc = SilaGroupedPersistence.ReadUtc(r), .Device = SilaGroupedPersistence.ReadResponse(r)} : ValidateRequest(value.Device.Request)
             With value.Device
                 ' Agreement and seat are checked only when the context already has an agreement id
                 ' above zero.
@@ -219,7 +219,7 @@ Friend NotInheritable Class SilaGroupedStateStore
     ''' stops in between, the index still holds the old digest, so the new file fails ValidSnapshot
     ''' against its watermark.
     ''' </summary>
-    Friend Function SaveSnapshot(ByVal context As SilaGroupedContext, ByVal index As SilaGroupedAuthorityIndex, ByVal state As SilaGroupedSnapshot, Optional ByVal supersedeOtherCodes As Boolean = False) As Boolean
+    Friend Function SaveSnapshot(ByVal context As VelratoGroupedContext, ByVal index As VelratoGroupedAuthorityIndex, ByVal state As VelratoGroupedSnapshot, Optional ByVal supersedeOtherCodes As Boolean = False) As Boolean
         Dim oldScope = index.Find(context.BusinessId, context.ActivationCode)
         ' Generation follows the previous scope for this business and code, e.g. a scope at 4
         ' gives 5 and a new scope gives 1. A zero device generation takes the same value.
@@ -232,11 +232,11 @@ Friend NotInheritable Class SilaGroupedStateStore
         DecodeSnapshot(bytes, context) : Dim store As New SilaActivationDurableFileStore(context.SnapshotPath, Nothing) : store.SaveAndVerify(bytes)
         Dim device = state.Device
         If oldScope IsNot Nothing Then index.Scopes.Remove(oldScope)
-        Dim retiredCodes As New List(Of SilaGroupedWatermark)()
+        Dim retiredCodes As New List(Of VelratoGroupedWatermark)()
         ' Collected after the old scope is removed, so only other codes of the same business are
         ' retired.
         If supersedeOtherCodes Then retiredCodes = index.Scopes.FindAll(Function(mark) mark.Business = context.BusinessId AndAlso mark.Code <> context.ActivationCode)
-        index.Scopes.Add(New SilaGroupedWatermark() With {.Business = context.BusinessId, .Code = context.ActivationCode, .Agreement = device.AgreementId, .Seat = device.DeviceSeatId, .Generation = state.Generation, .DeviceGeneration = state.DeviceGeneration, .RecoveredResetId = state.RecoveredResetId, .Digest = Digest(bytes), .ObservedUtc = state.ObservedUtc, .ServerUtc = device.ServerUtc.Value, .AgreementVersion = device.DeviceTerms.AgreementVersion, .ProfileVersion = device.DeviceTerms.ProfileVersion, .ActivityCode = device.DeviceTerms.ActivityCode})
+        index.Scopes.Add(New VelratoGroupedWatermark() With {.Business = context.BusinessId, .Code = context.ActivationCode, .Agreement = device.AgreementId, .Seat = device.DeviceSeatId, .Generation = state.Generation, .DeviceGeneration = state.DeviceGeneration, .RecoveredResetId = state.RecoveredResetId, .Digest = Digest(bytes), .ObservedUtc = state.ObservedUtc, .ServerUtc = device.ServerUtc.Value, .AgreementVersion = device.DeviceTerms.AgreementVersion, .ProfileVersion = device.DeviceTerms.ProfileVersion, .ActivityCode = device.DeviceTerms.ActivityCode})
         ' RetireScopes saves the cleanup queue before SaveIndex. Entries whose scopes are still in
         ' the index are skipped by RetryRetiredCleanup, so deletion waits until the index no
         ' longer lists them.
@@ -251,22 +251,22 @@ Friend NotInheritable Class SilaGroupedStateStore
     ''' Otherwise they are re-targeted to the surviving scope, and stay pending unless a fresh
     ''' watermark proves the reset was processed.
     ''' </summary>
-    Friend Sub RetireScopes(ByVal index As SilaGroupedAuthorityIndex, ByVal retired As List(Of SilaGroupedWatermark))
+    Friend Sub RetireScopes(ByVal index As VelratoGroupedAuthorityIndex, ByVal retired As List(Of VelratoGroupedWatermark))
         Dim cleanup = ReadRetiredCleanup()
         For Each item In retired
             If Not cleanup.Exists(Function(x) x.Key = item.Business AndAlso x.Value = item.Code) Then cleanup.Add(New KeyValuePair(Of Guid, String)(item.Business, item.Code))
             index.Scopes.Remove(item)
         Next
         ' Iterates a copy because tickets are removed and re-added inside the loop.
-        For Each reset In New List(Of SilaGroupedResetTicket)(index.Resets)
+        For Each reset In New List(Of VelratoGroupedResetTicket)(index.Resets)
             Dim activeScope = index.Find(reset.Request.BusinessId, reset.Request.ActivationCode)
             If activeScope Is Nothing OrElse activeScope.Agreement <> reset.Request.ExpectedAgreementId OrElse activeScope.Seat <> reset.Request.ExpectedDeviceSeatId Then
                 Dim seatScope = index.Scopes.Find(Function(mark) mark.Agreement = reset.Request.ExpectedAgreementId AndAlso mark.Seat = reset.Request.ExpectedDeviceSeatId)
                 index.Resets.Remove(reset)
                 If seatScope IsNot Nothing Then
-                    Dim replayedRequest = New SilaGroupedRequest(SilaGroupedOperation.StopDevice, Paths.AppCode, seatScope.Code, Paths.DeviceFingerprint, seatScope.Business, reset.Request.Epoch, seatScope.Agreement, seatScope.Seat, Nothing, Nothing, 0, Guid.Empty, Nothing)
+                    Dim replayedRequest = New VelratoGroupedRequest(SilaGroupedOperation.StopDevice, Paths.AppCode, seatScope.Code, Paths.DeviceFingerprint, seatScope.Business, reset.Request.Epoch, seatScope.Agreement, seatScope.Seat, Nothing, Nothing, 0, Guid.Empty, Nothing)
                     Dim processed = index.Scopes.Exists(Function(mark) mark.Agreement = seatScope.Agreement AndAlso mark.Seat = seatScope.Seat AndAlso mark.RecoveredResetId = reset.ResetId AndAlso mark.ServerUtc > reset.BarrierUtc)
-                    index.Resets.Add(New SilaGroupedResetTicket(replayedRequest, reset.BarrierUtc, reset.ResetId, reset.IsPending OrElse Not processed))
+                    index.Resets.Add(New VelratoGroupedResetTicket(replayedRequest, reset.BarrierUtc, reset.ResetId, reset.IsPending OrElse Not processed))
                 End If
             End If
         Next
@@ -289,7 +289,7 @@ Friend NotInheritable Class SilaGroupedStateStore
                                                                                                                                                                    Dim business = Guid.Parse(reader.ReadString()), code = reader.ReadString()
                                                                                                                                                                    ' The request is built only to check that the stored
                                                                                                                                                                    ' code survives construction unchanged.
-                                                                                                                                                                   Dim request = New SilaGroupedRequest(SilaGroupedOperation.Describe, Paths.AppCode, code, Nothing, Guid.Empty, 1, 0, 0, Nothing, Nothing, 0, Guid.Empty, Nothing)
+                                                                                                                                                                   Dim request = New VelratoGroupedRequest(SilaGroupedOperation.Describe, Paths.AppCode, code, Nothing, Guid.Empty, 1, 0, 0, Nothing, Nothing, 0, Guid.Empty, Nothing)
                                                                                                                                                                    If business = Guid.Empty OrElse request.ActivationCode <> code Then Throw New InvalidDataException("Invalid retired scope.")
                                                                                                                                                                    result.Add(New KeyValuePair(Of Guid, String)(business, code))
                                                                                                                                                                Next
@@ -307,7 +307,7 @@ Friend NotInheritable Class SilaGroupedStateStore
                                                                            End Sub)
         Dim store As New SilaActivationDurableFileStore(CleanupPath, Nothing) : store.SaveAndVerify(bytes)
     End Sub
-    Friend Function RetryRetiredCleanup(ByVal index As SilaGroupedAuthorityIndex) As Boolean
+    Friend Function RetryRetiredCleanup(ByVal index As VelratoGroupedAuthorityIndex) As Boolean
         Try
             Dim cleanup = ReadRetiredCleanup()
             If cleanup.Count = 0 Then Return True
@@ -346,7 +346,7 @@ Friend NotInheritable Class SilaGroupedStateStore
     ''' scope in its reach is not the lease's own seat and code with a server time after the denial.
     ''' With no scope in reach it is discarded.
     ''' </summary>
-    Private Shared Function CanDiscardRecoveredDenial(ByVal index As SilaGroupedAuthorityIndex, ByVal lease As SilaGroupedResponse, ByVal denial As SilaGroupedResponse) As Boolean
+    Private Shared Function CanDiscardRecoveredDenial(ByVal index As VelratoGroupedAuthorityIndex, ByVal lease As VelratoGroupedResponse, ByVal denial As VelratoGroupedResponse) As Boolean
         If Not SilaGroupedPolicy.CanDeviceLeaseRecover(lease, denial) Then
             Return False
         End If
@@ -383,7 +383,7 @@ Friend NotInheritable Class SilaGroupedStateStore
     ''' Tries every snapshot and .lkg on the seat and keeps only the last failure, thrown after the
     ''' loop. Scopes are not removed from the index here.
     ''' </summary>
-    Friend Sub PurgeSeat(ByVal index As SilaGroupedAuthorityIndex, ByVal agreement As Long, ByVal seat As Long)
+    Friend Sub PurgeSeat(ByVal index As VelratoGroupedAuthorityIndex, ByVal agreement As Long, ByVal seat As Long)
         Dim failure As Exception = Nothing
         For Each mark In index.Scopes
             If mark.Agreement = agreement AndAlso mark.Seat = seat Then

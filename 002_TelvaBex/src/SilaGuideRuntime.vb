@@ -4,16 +4,16 @@ Imports System.Windows.Forms
 Imports ZaldaTor.Core
 
 Public NotInheritable Class SilaGuideRuntime
-    Friend Shared AudienceOverride As Func(Of Boolean, SilaGuideAudience)
+    Friend Shared AudienceOverride As Func(Of Boolean, VelratoGuideAudience)
 
     Private Sub New()
     End Sub
 
-    Public Shared Function CurrentAudience(Optional showAll As Boolean = False) As SilaGuideAudience
+    Public Shared Function CurrentAudience(Optional showAll As Boolean = False) As VelratoGuideAudience
         ' When a test or host sets this hook, it replaces the whole audience calculation, and
         ' showAll is passed through unchecked.
         If AudienceOverride IsNot Nothing Then Return AudienceOverride(showAll)
-        Dim audience As New SilaGuideAudience With {
+        Dim audience As New VelratoGuideAudience With {
             .ShowAll = showAll AndAlso IsAdministrator()}
         Try
             If ProgDr IsNot Nothing AndAlso ProgDr.Table IsNot Nothing AndAlso
@@ -52,7 +52,7 @@ Public NotInheritable Class SilaGuideRuntime
         If Not IsDerivedEntry(name) Then Return False
         Try
             ' Demand signals refusal by throwing, so any exception here counts as no access.
-            SilaReportStudioService.Demand(SilaReportStudioContext.CaptureNative())
+            SilaReportStudioService.Demand(VelratoReportStudioContext.CaptureNative())
             Return True
         Catch
             Return False
@@ -69,13 +69,13 @@ Public NotInheritable Class SilaGuideRuntime
         End Try
     End Function
 
-    Public Shared Function Resolve(source As Form) As SilaGuideTopic
+    Public Shared Function Resolve(source As Form) As VelratoGuideTopic
         Return ResolveControl(source)
     End Function
 
-    Friend Shared Function ResolveControl(source As Control) As SilaGuideTopic
+    Friend Shared Function ResolveControl(source As Control) As VelratoGuideTopic
         If source Is Nothing Then Return Nothing
-        Dim nativeTopic As SilaGuideTopic = Nothing
+        Dim nativeTopic As VelratoGuideTopic = Nothing
         ' A topic from the native tour catalog wins over the guide catalog.
         If SilaGuideTourCatalog.TryResolveNativeTopic(source, nativeTopic) Then
             Return nativeTopic
@@ -158,12 +158,12 @@ Public NotInheritable Class SilaGuideRuntime
         End Try
     End Sub
 
-    Public Shared Sub Open(source As Form, topic As SilaGuideTopic,
+    Public Shared Sub Open(source As Form, topic As VelratoGuideTopic,
                                   Optional notFound As Boolean = False)
         OpenContext(source, topic, notFound)
     End Sub
 
-    Private Shared Sub OpenContext(source As Control, topic As SilaGuideTopic, notFound As Boolean)
+    Private Shared Sub OpenContext(source As Control, topic As VelratoGuideTopic, notFound As Boolean)
         ' Only one guide window is kept. A live one is retargeted and brought forward instead of a
         ' second being opened.
         Dim existing = Application.OpenForms.OfType(Of FrmUserGuide)() _
@@ -194,7 +194,7 @@ Public NotInheritable Class SilaGuideRuntime
 End Class
 
 Public NotInheritable Class SilaGuideTourStep
-    Public Property Conditions As New List(Of SilaGuideTourCondition)
+    Public Property Conditions As New List(Of VelratoGuideTourCondition)
     Public Property Id As String = String.Empty
     Public Property CoverageKey As String = String.Empty
     Public Property TargetKind As String = "control"
@@ -220,7 +220,7 @@ Public NotInheritable Class SilaGuideTourStep
 End Class
 
 Public NotInheritable Class SilaGuideTourDef
-    Public Property EntryWhen As New List(Of SilaGuideTourCondition)
+    Public Property EntryWhen As New List(Of VelratoGuideTourCondition)
     Public Property AutoSelect As Boolean = True
     Public Property SelectionPriority As Integer
     Public Property EntryRequiresCurrent As Boolean

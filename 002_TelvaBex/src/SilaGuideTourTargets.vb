@@ -89,7 +89,7 @@ Friend NotInheritable Class SilaGuideTourTargets
     ''' control whose type or a base type is named OrderForm and whose name or text contains
     ''' "Sales". Empty status means success, and any other value explains why Nothing was returned.
     ''' </summary>
-    Friend Shared Function FindContext(ByVal selector As String, ByVal caption As String, ByVal preferred As Control, ByVal guide As Form, ByRef status As String, Optional ByVal nativeTypes() As Integer = Nothing, Optional ByVal nativeCaption As String = "") As SilaGuideTourContext
+    Friend Shared Function FindContext(ByVal selector As String, ByVal caption As String, ByVal preferred As Control, ByVal guide As Form, ByRef status As String, Optional ByVal nativeTypes() As Integer = Nothing, Optional ByVal nativeCaption As String = "") As VelratoGuideTourContext
         status = "WaitingForForm"
         Dim parts() As String = (If(selector, String.Empty)).Split("@"c)
         Dim typeName As String = parts(0)
@@ -113,7 +113,7 @@ Friend NotInheritable Class SilaGuideTourTargets
                 End If
                 status = NativeModeStatus(node, nativeTypes, nativeCaption)
                 If status <> String.Empty Then Return Nothing
-                Return New SilaGuideTourContext() With { _
+                Return New VelratoGuideTourContext() With { _
                     .Root = node, _
                     .Window = node.FindForm() _
                 }
@@ -145,7 +145,7 @@ Friend NotInheritable Class SilaGuideTourTargets
             Return Nothing
         End If
         status = String.Empty
-        Return New SilaGuideTourContext() With { _
+        Return New VelratoGuideTourContext() With { _
             .Root = expandedMatches(0), _
             .Window = expandedMatches(0).FindForm() _
         }

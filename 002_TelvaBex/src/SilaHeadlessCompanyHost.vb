@@ -62,21 +62,21 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
         ' Cashier agent arguments are checked before anything else, and the command line is
         ' recorded before the service flags are read.
         If SilaCashierAgentHost.TryHandle(args, exitCode) Then Return True
-        SilaServiceInstaller.CommandLine = args.ToList()
+        VelratoServiceInstaller.CommandLine = args.ToList()
         If HasFlag(args, "--sila-service-company") Then
             exitCode = RunCompany(ArgumentValue(args, "--sila-service-company"), HasFlag(args, "--with-offsite"), HasFlag(args, "--local-copy-only"))
             Return True
         End If
         If HasFlag(args, "--install-service") Then
-            exitCode = SilaServiceInstaller.InstallFromCommandLine(ArgumentValue(args, "--install-root"), ArgumentValue(args, "--owner-sid"))
+            exitCode = VelratoServiceInstaller.InstallFromCommandLine(ArgumentValue(args, "--install-root"), ArgumentValue(args, "--owner-sid"))
             Return True
         End If
         If HasFlag(args, "--configure-service") Then
-            exitCode = SilaServiceInstaller.ConfigureFromCommandLine()
+            exitCode = VelratoServiceInstaller.ConfigureFromCommandLine()
             Return True
         End If
         If HasFlag(args, "--uninstall-service") Then
-            exitCode = SilaServiceInstaller.UninstallFromCommandLine()
+            exitCode = VelratoServiceInstaller.UninstallFromCommandLine()
             Return True
         End If
         Return False
@@ -89,13 +89,13 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
         If String.IsNullOrWhiteSpace(database) Then Return 2
         _isHeadless = True
         _localCopyOnly = localCopyOnly
-        SilaWhatsAppSessionKeyStore.ServiceMode = True
+        VelratoWhatsAppSessionKeyStore.ServiceMode = True
         _database = database.Trim()
         _installRoot = Application.StartupPath
         AllowsOffsite = withOffsite
         Log("START pid=" & Process.GetCurrentProcess().Id & " offsite=" & AllowsOffsite)
 
-        Dim connection As SilaServiceConnectionConfig = SilaServiceConnectionConfig.Load()
+        Dim connection As VelratoServiceConnectionConfig = VelratoServiceConnectionConfig.Load()
         ' These strings are taken before any fallback, so they keep pointing at the main server
         ' after a switch to the local copy. The return probe and the local copy service use them.
         _onlineCompanyConnection = connection.CompanyConnectionString(_database)
@@ -103,7 +103,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
         Try
             ApplyConnection(connection)
         Catch ex As Exception
-            Dim localConfig As SilaServiceConnectionConfig = SilaBranchLocalCopyService.LocalServiceConfig(_database, connection, _localProfile)
+            Dim localConfig As VelratoServiceConnectionConfig = SilaBranchLocalCopyService.LocalServiceConfig(_database, connection, _localProfile)
             If localConfig Is Nothing Then
                 Publish("تعذر الاتصال", Describe(ex))
                 Return 2
@@ -203,7 +203,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
         If _isHeadless Then Interlocked.Exchange(_roleChanged, 1)
     End Sub
 
-    Private Shared Sub ApplyConnection(config As SilaServiceConnectionConfig, Optional localProfile As SilaBranchLocalProfile = Nothing)
+    Private Shared Sub ApplyConnection(config As VelratoServiceConnectionConfig, Optional localProfile As SilaBranchLocalProfile = Nothing)
         My.Settings.server_name = config.ServerName
         My.Settings.name_sa = config.UserName
         My.Settings.pas_sa = config.Password
@@ -234,7 +234,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
     End Sub
 
     ''' <summary> يعيد نص العائق أو فارغًا إن فتحت الشركة والترخيص حاضر. </summary>
-    Private Shared Function OpenCompanyWithLicense(config As SilaServiceConnectionConfig) As String
+    Private Shared Function OpenCompanyWithLicense(config As VelratoServiceConnectionConfig) As String
         Try
             SilaActivationRuntime.ClearLicenseCompany()
             ' Only the local-copy-only mode on the main database probes the registry. If the
@@ -242,7 +242,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
             ' and the hourly licence check never runs.
             Dim licenseOpens As Boolean = Not _localCopyOnly OrElse _onLocalCopy OrElse RegistryOpens(config)
             If _onLocalCopy Then
-                Dim branchIdentity As SilaCompanyStartupIdentity = SilaBranchStartupIdentity.Resolve(_localProfile, _onlineRegistry, _database, True)
+                Dim branchIdentity As VelratoCompanyStartupIdentity = SilaBranchStartupIdentity.Resolve(_localProfile, _onlineRegistry, _database, True)
                 If branchIdentity Is Nothing Then Return "هذا الجهاز لم يفتح الشركة والاتصال متاح بعد آخر تحديث. انتظر عودة الاتصال وافتح الشركة مرة واحدة، وبعدها يكمل العمل على الفرع عند أي انقطاع."
                 SilaActivationRuntime.SelectBranchLicenseCompany(_onlineRegistry, _database, branchIdentity, Nothing)
             ElseIf licenseOpens Then
@@ -287,7 +287,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
     End Function
 
     ''' <summary>ضغطة واحدة بمهلة قصيرة: يميز انقطاع الشبكة عن جدار ثقيل.</summary>
-    Private Shared Function RegistryOpens(config As SilaServiceConnectionConfig) As Boolean
+    Private Shared Function RegistryOpens(config As VelratoServiceConnectionConfig) As Boolean
         Try
             ' The short timeout and pooling turned off make this a fresh single connection
             ' attempt. Only these three exception types mean "unreachable". Any other exception
@@ -310,7 +310,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
     End Function
 
     ''' <summary> يقرأ اسم الشركة من سجل COMPANY، أو يعيد فارغًا فلا يبقى إلا المعرّف. </summary>
-    Private Shared Function ReadCompanyDisplayName(config As SilaServiceConnectionConfig) As String
+    Private Shared Function ReadCompanyDisplayName(config As VelratoServiceConnectionConfig) As String
         Try
             Using connection As New SqlClient.SqlConnection(config.RegistryConnectionString())
                 connection.Open()
@@ -526,7 +526,7 @@ Friend NotInheritable Class SilaHeadlessCompanyHost
         Catch
         End Try
         If _localCopyOnly AndAlso state = "تعمل" AndAlso String.IsNullOrEmpty(detail) Then detail = If(_onLocalCopy, "نسخة الفرع المحلية فقط؛ الشركة لا تجيب", "نسخة الفرع المحلية فقط")
-        Dim companyStatus As New SilaServiceCompanyStatus With {.Database = _database, .State = state, .Detail = If(detail, String.Empty), .ProcessId = Process.GetCurrentProcess().Id, .UpdatedUtc = Date.UtcNow, .Workers = workers}
+        Dim companyStatus As New VelratoServiceCompanyStatus With {.Database = _database, .State = state, .Detail = If(detail, String.Empty), .ProcessId = Process.GetCurrentProcess().Id, .UpdatedUtc = Date.UtcNow, .Workers = workers}
         SilaServicePaths.WriteJson(SilaServicePaths.CompanyStatusFile(_database), companyStatus)
         ' The running state is published every 30 seconds and is kept out of the log.
         If state <> "تعمل" Then Log("STATE " & state & " " & detail)

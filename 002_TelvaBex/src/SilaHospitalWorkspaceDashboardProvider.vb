@@ -3,7 +3,7 @@ Imports System.Threading
 Imports DevExpress.Data
 
 Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
-    Inherits SilaWorkspaceModuleDashboardProviderBase
+    Inherits VelratoWorkspaceModuleDashboardProviderBase
     Implements ISilaWorkspacePagedModuleDashboardProvider
 
     Private ReadOnly _providerKey As String
@@ -65,7 +65,7 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
     ''' This routing must stay in line with LoadAsync so each provider's paged list matches its
     ''' dashboard. Any other key falls back to the visits list.
     ''' </summary>
-    Public Function LoadMovementPageAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage) Implements ISilaWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
+    Public Function LoadMovementPageAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage) Implements ISilaWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
         If String.Equals(_providerKey, "Hospital.Management", StringComparison.OrdinalIgnoreCase) Then
             Return LoadPatientFilesPageAsync(context, cancellationToken)
         End If
@@ -104,7 +104,7 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
             "fs.FirstVisitDate")
     End Function
 
-    Private Async Function LoadClinicVisitsPageAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage)
+    Private Async Function LoadClinicVisitsPageAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         Dim searchPredicate As String = SearchFilter(context, New String() {"s.SickNo", "s.SickName", "e.EiadaName", "d.DocName", "k.VisitType"})
         Dim drilldownPredicate As String = String.Empty
         If context IsNot Nothing AndAlso String.Equals(context.DrilldownKey, "VisitState", StringComparison.OrdinalIgnoreCase) Then
@@ -132,7 +132,7 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
         Return Await ExecuteMovementPageAsync(context, countSql, pageSql, cancellationToken)
     End Function
 
-    Private Async Function LoadClinicsAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
+    Private Async Function LoadClinicsAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
         Dim period As String = DateFilter("k.SaveDate", context)
         ' NULLIF maps clinic or doctor number 0 to NULL, and COUNT(DISTINCT) skips NULL.
         ' Visits without a clinic or doctor are therefore not counted as one extra active
@@ -169,7 +169,7 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
             .ChartTitle = "زيارات العيادات خلال الفترة",
             .ChartBinding = New SilaWorkspaceChartBindingDefinition() With {.ArgumentMember = "Argument", .ValueMember = "MetricValue", .ArgumentCaption = "العيادة", .ValueCaption = "عدد الزيارات", .ArgumentFormatString = "{A}", .ValueFormatString = "{V:N0}"},
             .DetailTitle = "أحدث زيارات العيادات",
-            .ChartKind = SilaWorkspaceModuleChartKind.Bar,
+            .ChartKind = VelratoWorkspaceModuleChartKind.Bar,
             .EmptyMessage = "لا توجد زيارات عيادات ضمن الفترة المحددة."}
         ' These captions match the column aliases of LoadClinicVisitsPageAsync; keep the two
         ' in step. RecordID and SickNo take negative positions ahead of the visible columns.
@@ -182,21 +182,21 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
             DetailColumn("التاريخ", "TblKhedma.SaveDate", 3, "dd/MM/yyyy", False, True, False, SummaryItemType.None, ""),
             DetailColumn("نوع الزيارة", "TblKhedma.VisitType", 4, "", False, True, False, SummaryItemType.None, ""),
             DetailColumn("الحالة", "TblKhedma.VisitDon", 5, "", False, True, False, SummaryItemType.None, "")})
-        AddMetric(snapshot, "زيارات العيادات", Number(clinicGroup, "ClinicVisitCount"), SilaWorkspaceMetricKind.Count, "ClinicVisitCount",
-                  False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(TblKhedma) within period", "Visit", "")
-        AddMetric(snapshot, "العيادات العاملة", Number(clinicGroup, "ActiveClinics"), SilaWorkspaceMetricKind.Count, "ActiveClinics",
-                  False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(DISTINCT TblKhedma.EiadaNo) within period", "Clinic", "")
-        AddMetric(snapshot, "الأطباء العاملون", Number(clinicGroup, "ActiveDoctors"), SilaWorkspaceMetricKind.Count, "ActiveDoctors",
-                  False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(DISTINCT TblKhedma.DocNo) within period", "Doctor", "")
-        AddMetric(snapshot, "قيد المتابعة", Number(clinicGroup, "ClinicFollowUp"), SilaWorkspaceMetricKind.Count, "ClinicFollowUp",
-                  False, SilaWorkspaceMetricAvailability.Available, "VisitState", "FollowUp", "CurrentPeriod", "COUNT(TblKhedma) where VisitDon is not completed", "Visit", "")
+        AddMetric(snapshot, "زيارات العيادات", Number(clinicGroup, "ClinicVisitCount"), VelratoWorkspaceMetricKind.Count, "ClinicVisitCount",
+                  False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(TblKhedma) within period", "Visit", "")
+        AddMetric(snapshot, "العيادات العاملة", Number(clinicGroup, "ActiveClinics"), VelratoWorkspaceMetricKind.Count, "ActiveClinics",
+                  False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(DISTINCT TblKhedma.EiadaNo) within period", "Clinic", "")
+        AddMetric(snapshot, "الأطباء العاملون", Number(clinicGroup, "ActiveDoctors"), VelratoWorkspaceMetricKind.Count, "ActiveDoctors",
+                  False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(DISTINCT TblKhedma.DocNo) within period", "Doctor", "")
+        AddMetric(snapshot, "قيد المتابعة", Number(clinicGroup, "ClinicFollowUp"), VelratoWorkspaceMetricKind.Count, "ClinicFollowUp",
+                  False, VelratoWorkspaceMetricAvailability.Available, "VisitState", "FollowUp", "CurrentPeriod", "COUNT(TblKhedma) where VisitDon is not completed", "Visit", "")
         ' Must run after every AddMetric call, since it only fills commands on metrics that
         ' already exist.
         ApplyHospitalDetailCommands(snapshot)
         Return snapshot
     End Function
 
-    Private Async Function LoadInpatientAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
+    Private Async Function LoadInpatientAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
         ' Both columns are required. If either is missing, DueDoses stays NULL, the metric is
         ' marked MissingData and no alert is raised.
         Dim hasMedicationScheduleColumns As Boolean =
@@ -244,7 +244,7 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
             .ChartTitle = "ملفات الدخول خلال الفترة",
             .ChartBinding = New SilaWorkspaceChartBindingDefinition() With {.ArgumentMember = "Argument", .ValueMember = "MetricValue", .ArgumentCaption = "التاريخ", .ValueCaption = "عدد ملفات الدخول", .ArgumentFormatString = "{A:dd/MM}", .ValueFormatString = "{V:N0}"},
             .DetailTitle = "المقيمون الآن",
-            .ChartKind = SilaWorkspaceModuleChartKind.Bar,
+            .ChartKind = VelratoWorkspaceModuleChartKind.Bar,
             .EmptyMessage = "لا يوجد مرضى مقيمون الآن."}
         ' These captions match the column aliases of LoadOpenAdmissionsPageAsync; keep the two
         ' in step.
@@ -258,25 +258,25 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
             DetailColumn("السرير", "TblEwa.BedNo", 4, "", False, True, False, SummaryItemType.None, ""),
             DetailColumn("الدخول", "TblEwa.EnterDate", 5, "dd/MM/yyyy", False, True, False, SummaryItemType.None, ""),
             DetailColumn("الأيام", "DATEDIFF(day,TblEwa.EnterDate,GETDATE())", 6, "", False, True, False, SummaryItemType.None, "")})
-        AddMetric(snapshot, "المقيمون الآن", Number(inpatientGroup, "CurrentAdmissions"), SilaWorkspaceMetricKind.Count, "CurrentAdmissions",
-                  False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(TblEwa) not deleted and not discharged", "Admission", "")
-        AddMetric(snapshot, "دخول الفترة", Number(inpatientGroup, "PeriodAdmissions"), SilaWorkspaceMetricKind.Count, "PeriodAdmissions",
-                  False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(TblEwa.EnterDate) within period", "Admission", "")
-        AddMetric(snapshot, "خروج الفترة", Number(inpatientGroup, "PeriodDischarges"), SilaWorkspaceMetricKind.Count, "PeriodDischarges",
-                  False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(TblEwa.ExitDate) within period where FileExit=1", "Admission", "")
+        AddMetric(snapshot, "المقيمون الآن", Number(inpatientGroup, "CurrentAdmissions"), VelratoWorkspaceMetricKind.Count, "CurrentAdmissions",
+                  False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(TblEwa) not deleted and not discharged", "Admission", "")
+        AddMetric(snapshot, "دخول الفترة", Number(inpatientGroup, "PeriodAdmissions"), VelratoWorkspaceMetricKind.Count, "PeriodAdmissions",
+                  False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(TblEwa.EnterDate) within period", "Admission", "")
+        AddMetric(snapshot, "خروج الفترة", Number(inpatientGroup, "PeriodDischarges"), VelratoWorkspaceMetricKind.Count, "PeriodDischarges",
+                  False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(TblEwa.ExitDate) within period where FileExit=1", "Admission", "")
         ' The last argument is the figure already formatted to one decimal in the user's
         ' culture.
         AddMetric(
-            snapshot, "متوسط الإقامة (يوم)", Number(inpatientGroup, "AverageStay"), SilaWorkspaceMetricKind.Count, "AverageStay",
-            False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod",
+            snapshot, "متوسط الإقامة (يوم)", Number(inpatientGroup, "AverageStay"), VelratoWorkspaceMetricKind.Count, "AverageStay",
+            False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod",
             "AVG(days from EnterDate to ExitDate, minimum 1) for discharges within period", "Admission",
             Number(inpatientGroup, "AverageStay").ToString("N1", CultureInfo.CurrentCulture))
         ' The availability follows the same column check as the SQL.
-        AddMetric(snapshot, "جرعات حان موعدها", Number(inpatientGroup, "DueDoses"), SilaWorkspaceMetricKind.Count, "DueDoses",
-                  False, If(hasMedicationScheduleColumns, SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.MissingData), "", "", "CurrentState",
+        AddMetric(snapshot, "جرعات حان موعدها", Number(inpatientGroup, "DueDoses"), VelratoWorkspaceMetricKind.Count, "DueDoses",
+                  False, If(hasMedicationScheduleColumns, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.MissingData), "", "", "CurrentState",
                   "COUNT(TblMedicalMedicationSchedule) Status=Due and scheduled time reached, open admissions", "Dose", "")
-        AddMetric(snapshot, "عمليات الفترة", Number(inpatientGroup, "PeriodOperations"), SilaWorkspaceMetricKind.Count, "PeriodOperations",
-                  False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(TblAlamalyat.SaveDate) within period", "Operation", "")
+        AddMetric(snapshot, "عمليات الفترة", Number(inpatientGroup, "PeriodOperations"), VelratoWorkspaceMetricKind.Count, "PeriodOperations",
+                  False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(TblAlamalyat.SaveDate) within period", "Operation", "")
         ' The column check comes first, so no alert is raised from a count that could not be
         ' taken.
         If hasMedicationScheduleColumns AndAlso Number(inpatientGroup, "DueDoses") > 0 Then
@@ -292,7 +292,7 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
     ''' The open-admissions list ignores the period and shows every admission that is neither
     ''' deleted nor discharged. Day counts below 1 show as 1.
     ''' </summary>
-    Private Async Function LoadOpenAdmissionsPageAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage)
+    Private Async Function LoadOpenAdmissionsPageAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         Dim searchPredicate As String = SearchFilter(context, New String() {"e.EnterNo", "s.SickNo", "s.SickName", "d.EiadaName", "r.ItemName", "e.BedNo"})
         Dim baseFrom As String = " FROM TblEwa e LEFT JOIN TblSick s ON s.SickNo=e.SickNo LEFT JOIN TblEiada d ON d.EiadaNo=e.EiadaNo LEFT JOIN TblItem r ON r.ItemID=e.ItemID WHERE ISNULL(e.Del,0)<>1 AND ISNULL(e.FileExit,0)<>1" & searchPredicate
         Dim countSql As String = "SELECT COUNT(1) AS TotalRows" & baseFrom
@@ -309,7 +309,7 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
         Return Await ExecuteMovementPageAsync(context, countSql, pageSql, cancellationToken)
     End Function
 
-    Private Async Function LoadVisitsPageAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage)
+    Private Async Function LoadVisitsPageAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         ' Starts with a space because it is appended straight after WHERE.
         Dim baseFilter As String = " ISNULL(k.Del,0)<>1" & DateFilter("k.SaveDate", context)
         Dim searchPredicate As String = SearchFilter(context, New String() {"s.SickNo", "s.SickName", "k.VisitType", "k.MainComplain"})
@@ -341,7 +341,7 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
         Return Await ExecuteMovementPageAsync(context, countSql, pageSql, cancellationToken)
     End Function
 
-    Private Async Function LoadPatientFilesPageAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage)
+    Private Async Function LoadPatientFilesPageAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         Dim cte As String = BuildPatientFirstSeenCte()
         Dim dateExpression As String = GetPatientDateExpression()
         Dim periodFilter As String = DateFilter(dateExpression, context)
@@ -381,7 +381,7 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
     ''' Same routing as LoadMovementPageAsync. Keys other than the three named ones fall through
     ''' to the visits dashboard below.
     ''' </summary>
-    Public Overrides Async Function LoadAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
+    Public Overrides Async Function LoadAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
         If String.Equals(_providerKey, "Hospital.Management", StringComparison.OrdinalIgnoreCase) Then Return Await LoadManagementAsync(context, cancellationToken)
         If String.Equals(_providerKey, "Hospital.Clinics", StringComparison.OrdinalIgnoreCase) Then Return Await LoadClinicsAsync(context, cancellationToken)
         If String.Equals(_providerKey, "Hospital.Inpatient", StringComparison.OrdinalIgnoreCase) Then Return Await LoadInpatientAsync(context, cancellationToken)
@@ -434,7 +434,7 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
             .ChartTitle = "حركة الزيارات خلال الفترة",
             .ChartBinding = New SilaWorkspaceChartBindingDefinition() With {.ArgumentMember = "Argument", .ValueMember = "MetricValue", .ArgumentCaption = "التاريخ", .ValueCaption = "عدد الزيارات", .ArgumentFormatString = "{A:dd/MM}", .ValueFormatString = "{V:N0}"},
             .DetailTitle = "أحدث زيارات المرضى",
-            .ChartKind = SilaWorkspaceModuleChartKind.Line,
+            .ChartKind = VelratoWorkspaceModuleChartKind.Line,
             .EmptyMessage = "لا توجد زيارات مرضى ضمن الفترة المحددة."}
         ' These captions match the aliases of LoadVisitsPageAsync. The amount column exists in
         ' the page rows only when amounts may be viewed.
@@ -448,16 +448,16 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
             DetailColumn("الشكوى الرئيسية", "TblKhedma.MainComplain", 4, "", False, True, False, SummaryItemType.None, ""),
             DetailColumn("صافي الخدمة", "COALESCE(TblKhedma.Alsafy,TblKhedma.Total)", 5, "N3", True, True, False, SummaryItemType.None, "SystemCurrency"),
             DetailColumn("الحالة", "TblKhedma.VisitDon", 6, "", False, True, False, SummaryItemType.None, "")})
-        AddMetric(snapshot, "زيارات الفترة", Number(firstRow, "VisitCount"), SilaWorkspaceMetricKind.Count, "VisitCount",
-                  False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(TblKhedma) within period", "Visit", "")
-        AddMetric(snapshot, "المرضى الفريدون", Number(firstRow, "VisitedPatients"), SilaWorkspaceMetricKind.Count, "VisitedPatients",
-                  False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(DISTINCT TblKhedma.SickNo) within period", "Patient", "")
-        AddMetric(snapshot, "الزيارات المكتملة", Number(firstRow, "CompletedVisits"), SilaWorkspaceMetricKind.Count, "CompletedVisits",
-                  False, SilaWorkspaceMetricAvailability.Available, "VisitState", "Completed", "CurrentPeriod", "COUNT(TblKhedma) where VisitDon is completed", "Visit", "")
-        AddMetric(snapshot, "قيد المتابعة", Number(firstRow, "FollowUpVisits"), SilaWorkspaceMetricKind.Count, "FollowUpVisits",
-                  False, SilaWorkspaceMetricAvailability.Available, "VisitState", "FollowUp", "CurrentPeriod", "COUNT(TblKhedma) where VisitDon is not completed", "Visit", "")
-        AddMetric(snapshot, "صافي الخدمات", Number(firstRow, "ServiceValue"), SilaWorkspaceMetricKind.Amount, "ServiceValue",
-                  True, If(canViewAmounts, SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.AmountsRestricted), "", "", "CurrentPeriod",
+        AddMetric(snapshot, "زيارات الفترة", Number(firstRow, "VisitCount"), VelratoWorkspaceMetricKind.Count, "VisitCount",
+                  False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(TblKhedma) within period", "Visit", "")
+        AddMetric(snapshot, "المرضى الفريدون", Number(firstRow, "VisitedPatients"), VelratoWorkspaceMetricKind.Count, "VisitedPatients",
+                  False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentPeriod", "COUNT(DISTINCT TblKhedma.SickNo) within period", "Patient", "")
+        AddMetric(snapshot, "الزيارات المكتملة", Number(firstRow, "CompletedVisits"), VelratoWorkspaceMetricKind.Count, "CompletedVisits",
+                  False, VelratoWorkspaceMetricAvailability.Available, "VisitState", "Completed", "CurrentPeriod", "COUNT(TblKhedma) where VisitDon is completed", "Visit", "")
+        AddMetric(snapshot, "قيد المتابعة", Number(firstRow, "FollowUpVisits"), VelratoWorkspaceMetricKind.Count, "FollowUpVisits",
+                  False, VelratoWorkspaceMetricAvailability.Available, "VisitState", "FollowUp", "CurrentPeriod", "COUNT(TblKhedma) where VisitDon is not completed", "Visit", "")
+        AddMetric(snapshot, "صافي الخدمات", Number(firstRow, "ServiceValue"), VelratoWorkspaceMetricKind.Amount, "ServiceValue",
+                  True, If(canViewAmounts, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.AmountsRestricted), "", "", "CurrentPeriod",
                   "SUM(COALESCE(TblKhedma.Alsafy,TblKhedma.Total)) within period", "Visit", "")
         ' Raised for any open follow-up visit in the period; zero follow-ups raise no alert.
         If Number(firstRow, "FollowUpVisits") > 0 Then
@@ -469,7 +469,7 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
         Return snapshot
     End Function
 
-    Private Async Function LoadManagementAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
+    Private Async Function LoadManagementAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
         Dim cte As String = BuildPatientFirstSeenCte()
         Dim dateExpression As String = GetPatientDateExpression()
         Dim periodFilter As String = DateFilter(dateExpression, context)
@@ -520,7 +520,7 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
             .ChartTitle = If(SilaRuntimeSchemaInspector.HasDatabaseColumn("TblSick", "SaveDate"), "ملفات المرضى الجديدة خلال الفترة", "أول ظهور مسجل لملفات المرضى خلال الفترة"),
             .ChartBinding = New SilaWorkspaceChartBindingDefinition() With {.ArgumentMember = "Argument", .ValueMember = "MetricValue", .ArgumentCaption = "التاريخ", .ValueCaption = "عدد الملفات", .ArgumentFormatString = "{A:dd/MM}", .ValueFormatString = "{V:N0}"},
             .DetailTitle = "أحدث ملفات المرضى",
-            .ChartKind = SilaWorkspaceModuleChartKind.Line,
+            .ChartKind = VelratoWorkspaceModuleChartKind.Line,
             .EmptyMessage = "لا توجد ملفات مرضى مطابقة للبحث."}
         ' Labels and sources follow the same TblSick.SaveDate check as
         ' GetPatientDateExpression, so the caption names the date actually shown.
@@ -535,19 +535,19 @@ Public NotInheritable Class SilaHospitalWorkspaceDashboardProvider
             DetailColumn("الشركة", "TblCompany.ComName", 3, "", False, True, False, SummaryItemType.None, "")})
         ' Each metric key must match an entry in HospitalDetailCommands to get a detail
         ' screen.
-        AddMetric(snapshot, "ملفات المرضى", Number(firstRow, "PatientCount"), SilaWorkspaceMetricKind.Count, "PatientCount",
-                  False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(TblSick)", "Patient", "")
+        AddMetric(snapshot, "ملفات المرضى", Number(firstRow, "PatientCount"), VelratoWorkspaceMetricKind.Count, "PatientCount",
+                  False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(TblSick)", "Patient", "")
         AddMetric(snapshot, If(SilaRuntimeSchemaInspector.HasDatabaseColumn("TblSick", "SaveDate"), "ملفات جديدة", "ملفات ظهرت أول مرة"),
-                  Number(firstRow, "NewPatientCount"), SilaWorkspaceMetricKind.Count, "NewPatientCount",
-                  False, SilaWorkspaceMetricAvailability.Available, "PatientState", "New", "CurrentPeriod", patientDateSource & " within period", "Patient", "")
-        AddMetric(snapshot, "الأطباء", Number(firstRow, "DoctorCount"), SilaWorkspaceMetricKind.Count, "DoctorCount",
-                  False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(doctor records)", "Doctor", "")
-        AddMetric(snapshot, "العيادات", Number(firstRow, "ClinicCount"), SilaWorkspaceMetricKind.Count, "ClinicCount",
-                  False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(clinic records)", "Clinic", "")
-        AddMetric(snapshot, "الشركات", Number(firstRow, "CompanyCount"), SilaWorkspaceMetricKind.Count, "CompanyCount",
-                  False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(company records)", "Company", "")
-        AddMetric(snapshot, "الخدمات المعرفة", Number(firstRow, "ServiceCount"), SilaWorkspaceMetricKind.Count, "ServiceCount",
-                  False, SilaWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(service definitions)", "Service", "")
+                  Number(firstRow, "NewPatientCount"), VelratoWorkspaceMetricKind.Count, "NewPatientCount",
+                  False, VelratoWorkspaceMetricAvailability.Available, "PatientState", "New", "CurrentPeriod", patientDateSource & " within period", "Patient", "")
+        AddMetric(snapshot, "الأطباء", Number(firstRow, "DoctorCount"), VelratoWorkspaceMetricKind.Count, "DoctorCount",
+                  False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(doctor records)", "Doctor", "")
+        AddMetric(snapshot, "العيادات", Number(firstRow, "ClinicCount"), VelratoWorkspaceMetricKind.Count, "ClinicCount",
+                  False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(clinic records)", "Clinic", "")
+        AddMetric(snapshot, "الشركات", Number(firstRow, "CompanyCount"), VelratoWorkspaceMetricKind.Count, "CompanyCount",
+                  False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(company records)", "Company", "")
+        AddMetric(snapshot, "الخدمات المعرفة", Number(firstRow, "ServiceCount"), VelratoWorkspaceMetricKind.Count, "ServiceCount",
+                  False, VelratoWorkspaceMetricAvailability.Available, "", "", "CurrentState", "COUNT(service definitions)", "Service", "")
         ' Must run after every AddMetric call, since it only fills commands on metrics that
         ' already exist.
         ApplyHospitalDetailCommands(snapshot)

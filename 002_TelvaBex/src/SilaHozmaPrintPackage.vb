@@ -10,18 +10,18 @@ Public NotInheritable Class SilaHozmaPrintPackage
     Private ReadOnly _itemID As Long
     Private ReadOnly _displayItemName As String
     Private ReadOnly _packageBarcode As String
-    Private ReadOnly _slabs As List(Of SilaHozmaPrintSlab)
+    Private ReadOnly _slabs As List(Of VelratoHozmaPrintSlab)
     Private ReadOnly _invalidBarcodes As List(Of String)
 
-    Friend Sub New(itemId As Long, displayItemName As String, packageBarcode As String, slabs As List(Of SilaHozmaPrintSlab))
+    Friend Sub New(itemId As Long, displayItemName As String, packageBarcode As String, slabs As List(Of VelratoHozmaPrintSlab))
         _itemID = itemId
         _displayItemName = If(displayItemName, String.Empty)
         _packageBarcode = If(packageBarcode, String.Empty).Trim()
         ' The list is kept by reference, not copied, so later changes to it by the caller would
         ' bypass the size check below.
-        _slabs = If(slabs, New List(Of SilaHozmaPrintSlab)())
+        _slabs = If(slabs, New List(Of VelratoHozmaPrintSlab)())
         _invalidBarcodes = New List(Of String)()
-        For Each slab As SilaHozmaPrintSlab In _slabs
+        For Each slab As VelratoHozmaPrintSlab In _slabs
             If slab.LengthMeters <= 0D OrElse slab.WidthMeters <= 0D Then
                 ' A slab with no barcode still gets an entry, so every invalid slab is counted.
                 Dim barcode As String = If(String.IsNullOrWhiteSpace(slab.ItemBarcode), "(بدون باركود)", slab.ItemBarcode)
@@ -48,7 +48,7 @@ Public NotInheritable Class SilaHozmaPrintPackage
         End Get
     End Property
 
-    Public ReadOnly Property Slabs As IList(Of SilaHozmaPrintSlab)
+    Public ReadOnly Property Slabs As IList(Of VelratoHozmaPrintSlab)
         Get
             ' Callers get a read-only view of the same list, not a copy.
             Return _slabs.AsReadOnly()
@@ -70,7 +70,7 @@ Public NotInheritable Class SilaHozmaPrintPackage
     Public ReadOnly Property TotalAreaSquareMeters As Decimal
         Get
             Dim total As Decimal = 0D
-            For Each slab As SilaHozmaPrintSlab In _slabs
+            For Each slab As VelratoHozmaPrintSlab In _slabs
                 total += slab.AreaSquareMeters
             Next
             Return total
@@ -107,7 +107,7 @@ Public NotInheritable Class SilaHozmaPrintPackage
         table.Columns.Add("DimensionText", GetType(String))
 
         For index As Integer = 0 To _slabs.Count - 1
-            Dim slab As SilaHozmaPrintSlab = _slabs(index)
+            Dim slab As VelratoHozmaPrintSlab = _slabs(index)
             Dim row As DataRow = table.NewRow()
             ' Numbering is 1-based and follows list order, which BuildPackage sorts by BarcodeID.
             row("Sequence") = index + 1
@@ -168,7 +168,7 @@ Public NotInheritable Class SilaHozmaPrintPackage
                 Dim hasRow As Boolean = slabIndex < _slabs.Count
                 pageRow("HasRow" & suffix) = hasRow
                 If hasRow Then
-                    Dim slab As SilaHozmaPrintSlab = _slabs(slabIndex)
+                    Dim slab As VelratoHozmaPrintSlab = _slabs(slabIndex)
                     pageRow("Sequence" & suffix) = slabIndex + 1
                     pageRow("ItemBarcode" & suffix) = slab.ItemBarcode
                     ' Width is passed first here, so the text reads area = length × width. That is
@@ -207,10 +207,10 @@ Public NotInheritable Class SilaHozmaPrintLogic
     Private Sub New()
     End Sub
 
-    Public Shared Function BuildPackage(itemId As Long, itemName As String, itemFullName As String, packageBarcode As String, rows As IEnumerable(Of SilaHozmaPrintSlab)) As SilaHozmaPrintPackage
-        Dim slabs As New List(Of SilaHozmaPrintSlab)()
+    Public Shared Function BuildPackage(itemId As Long, itemName As String, itemFullName As String, packageBarcode As String, rows As IEnumerable(Of VelratoHozmaPrintSlab)) As SilaHozmaPrintPackage
+        Dim slabs As New List(Of VelratoHozmaPrintSlab)()
         If rows IsNot Nothing Then
-            For Each row As SilaHozmaPrintSlab In rows
+            For Each row As VelratoHozmaPrintSlab In rows
                 ' Sold slabs (non-zero BarcodeSale) and null entries are dropped even when the
                 ' caller did not filter them.
                 If row IsNot Nothing AndAlso row.BarcodeSale = 0 Then
@@ -221,7 +221,7 @@ Public NotInheritable Class SilaHozmaPrintLogic
 
         ' Sorting by BarcodeID fixes the sequence numbers whatever the input order. Slabs with
         ' equal IDs have no guaranteed order.
-        slabs.Sort(Function(left As SilaHozmaPrintSlab, right As SilaHozmaPrintSlab) left.BarcodeID.CompareTo(right.BarcodeID))
+        slabs.Sort(Function(left As VelratoHozmaPrintSlab, right As VelratoHozmaPrintSlab) left.BarcodeID.CompareTo(right.BarcodeID))
 
         Return New SilaHozmaPrintPackage(itemId, BuildDisplayItemName(itemName, itemFullName), packageBarcode, slabs)
     End Function
@@ -317,14 +317,14 @@ Public NotInheritable Class SilaHozmaPrintService
     Friend Shared Function BuildPackage(itemId As Long, packageBarcode As String, table As DataTable) As SilaHozmaPrintPackage
         Dim itemName As String = String.Empty
         Dim fullName As String = String.Empty
-        Dim rows As New List(Of SilaHozmaPrintSlab)()
+        Dim rows As New List(Of VelratoHozmaPrintSlab)()
         If table IsNot Nothing Then
             For Each row As DataRow In table.Rows
                 ' The item names come from the first row that has them. The query joins every row
                 ' to the same item.
                 If itemName = String.Empty Then itemName = ReadString(row, "ItemName")
                 If fullName = String.Empty Then fullName = ReadString(row, "ItemFullName")
-                rows.Add(New SilaHozmaPrintSlab(
+                rows.Add(New VelratoHozmaPrintSlab(
                     ReadInt64(row, "BarcodeID"),
                     ReadString(row, "ItemBarcode"),
                     ReadDecimal(row, "Altol"),

@@ -8,7 +8,7 @@ Imports System.Threading
 Public NotInheritable Class SilaImportEngine
 
     Private ReadOnly _profile As SilaImportProfile
-    Private ReadOnly _context As SilaImportHostContext
+    Private ReadOnly _context As VelratoImportHostContext
     Private ReadOnly _book As New SilaImportRowBook()
 
     Private _preview As New SilaImportLookupPreview()
@@ -23,10 +23,10 @@ Public NotInheritable Class SilaImportEngine
     ''' </summary>
     Public Property KeepDraftRow As Boolean
 
-    Public Sub New(profile As SilaImportProfile, context As SilaImportHostContext)
+    Public Sub New(profile As SilaImportProfile, context As VelratoImportHostContext)
         If profile Is Nothing Then Throw New ArgumentNullException(NameOf(profile))
         _profile = profile
-        _context = If(context, New SilaImportHostContext())
+        _context = If(context, New VelratoImportHostContext())
     End Sub
 
     Public ReadOnly Property Profile As SilaImportProfile
@@ -35,7 +35,7 @@ Public NotInheritable Class SilaImportEngine
         End Get
     End Property
 
-    Public ReadOnly Property Context As SilaImportHostContext
+    Public ReadOnly Property Context As VelratoImportHostContext
         Get
             Return _context
         End Get
@@ -260,8 +260,8 @@ Public NotInheritable Class SilaImportEngine
     ''' totals band; otherwise the labelled row counts as a footer only when it leaves
     ''' every amount/quantity column empty, instead of letting VALUE validation reject it.
     ''' </summary>
-    Private Shared Function IsFooterRow(cells As String(), detection As SilaImportHeaderDetection,
-                                        columns As IList(Of SilaImportColumnDefinition)) As Boolean
+    Private Shared Function IsFooterRow(cells As String(), detection As VelratoImportHeaderDetection,
+                                        columns As IList(Of VelratoImportColumnDefinition)) As Boolean
         If cells Is Nothing OrElse detection Is Nothing OrElse Not HasFooterLabel(cells) Then Return False
         ' The checks run in order: label first, then required value, then the totals-band test. A
         ' required value always wins, whatever the label says.
@@ -310,9 +310,9 @@ Public NotInheritable Class SilaImportEngine
     ''' Whether <paramref name="cells"/> carries a real value under a mapped column —
     ''' a value decisive for the row being data rather than a totals-band label row.
     ''' </summary>
-    Private Shared Function HasMappedValue(cells As String(), detection As SilaImportHeaderDetection,
-                                           columns As IList(Of SilaImportColumnDefinition),
-                                           matches As Func(Of SilaImportColumnDefinition, Boolean),
+    Private Shared Function HasMappedValue(cells As String(), detection As VelratoImportHeaderDetection,
+                                           columns As IList(Of VelratoImportColumnDefinition),
+                                           matches As Func(Of VelratoImportColumnDefinition, Boolean),
                                            Optional ignoreFooterLabels As Boolean = False) As Boolean
         For Each pair In detection.Map
             Dim column = ColumnOf(columns, pair.Value)
@@ -328,8 +328,8 @@ Public NotInheritable Class SilaImportEngine
         Return False
     End Function
 
-    Private Shared Function ColumnOf(columns As IList(Of SilaImportColumnDefinition),
-                                     fieldName As String) As SilaImportColumnDefinition
+    Private Shared Function ColumnOf(columns As IList(Of VelratoImportColumnDefinition),
+                                     fieldName As String) As VelratoImportColumnDefinition
         For Each column In columns
             ' Field names match case-insensitively, and the first matching column wins.
             If String.Equals(column.FieldName, fieldName, StringComparison.OrdinalIgnoreCase) Then Return column
@@ -338,7 +338,7 @@ Public NotInheritable Class SilaImportEngine
     End Function
 
     ''' <summary>The columns identifying the account/item a row applies to.</summary>
-    Private Shared Function IsAccountColumn(column As SilaImportColumnDefinition) As Boolean
+    Private Shared Function IsAccountColumn(column As VelratoImportColumnDefinition) As Boolean
         Select Case column.FieldName.ToLowerInvariant()
             Case "account", "accountname", "itemname", "itemcode", "itembarcode"
                 Return True
@@ -347,7 +347,7 @@ Public NotInheritable Class SilaImportEngine
     End Function
 
     ''' <summary>The columns carrying a row's money/quantity values.</summary>
-    Private Shared Function IsAmountColumn(column As SilaImportColumnDefinition) As Boolean
+    Private Shared Function IsAmountColumn(column As VelratoImportColumnDefinition) As Boolean
         Select Case column.FieldName.ToLowerInvariant()
             Case "kmia", "physicalqty", "debit", "credit", "amount"
                 Return True
@@ -373,10 +373,10 @@ Public NotInheritable Class SilaImportEngine
         SilaImportMappingStore.Save(_profile.Key, plan.Detection.Signature, plan.Detection.Map)
     End Sub
 
-    Private _editor As SilaImportGridEditor
+    Private _editor As VelratoImportGridEditor
 
     ''' <summary>The spreadsheet-like grid editor over the row book (lazily created, with undo/redo).</summary>
-    Public ReadOnly Property Editor As SilaImportGridEditor
+    Public ReadOnly Property Editor As VelratoImportGridEditor
         Get
             If _editor Is Nothing Then
                 Dim fields As New List(Of String)()
@@ -385,7 +385,7 @@ Public NotInheritable Class SilaImportEngine
                 For Each column In _profile.VisibleColumns()
                     fields.Add(column.FieldName)
                 Next
-                _editor = New SilaImportGridEditor(_book, fields)
+                _editor = New VelratoImportGridEditor(_book, fields)
             End If
             Return _editor
         End Get
@@ -508,7 +508,7 @@ Public NotInheritable Class SilaImportEngine
     ''' Completes a grid edit the view has already made: re-checks the affected rows,
     ''' keeps the draft normalised, and invalidates a now-stale Validate.
     ''' </summary>
-    Public Function ApplyEdit(operation As SilaImportEditOperation) As SilaImportEditOperation
+    Public Function ApplyEdit(operation As VelratoImportEditOperation) As VelratoImportEditOperation
         If operation Is Nothing OrElse operation.IsEmpty Then Return operation
         For Each key In operation.AffectedKeys()
             ' FindByKey can return Nothing for a removed row; ValidateRowQuick ignores it.
@@ -519,11 +519,11 @@ Public NotInheritable Class SilaImportEngine
         Return operation
     End Function
 
-    Public Function UndoEdit() As SilaImportEditOperation
+    Public Function UndoEdit() As VelratoImportEditOperation
         Return ApplyEdit(Editor.Undo())
     End Function
 
-    Public Function RedoEdit() As SilaImportEditOperation
+    Public Function RedoEdit() As VelratoImportEditOperation
         Return ApplyEdit(Editor.Redo())
     End Function
 

@@ -25,10 +25,10 @@ Public NotInheritable Class SilaItemCategoryPathResolver
 
     Public Const MaximumDepth As Integer = 10
 
-    Private ReadOnly _snapshot As SilaItemCategoryHierarchySnapshot
+    Private ReadOnly _snapshot As VelratoItemCategoryHierarchySnapshot
     Private ReadOnly _children As New Dictionary(Of Long, List(Of SilaItemCategoryRecord))()
 
-    Public Sub New(snapshot As SilaItemCategoryHierarchySnapshot)
+    Public Sub New(snapshot As VelratoItemCategoryHierarchySnapshot)
         _snapshot = snapshot
         For Each record In snapshot.AllRecords
             ' Top-level categories have no parent, so they are grouped under key 0.

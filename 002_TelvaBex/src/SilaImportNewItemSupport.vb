@@ -13,45 +13,45 @@ Friend NotInheritable Class SilaImportNewItemSupport
     ' [الأعمدة — شاشة استيراد الأصناف]
     '==========================
 
-    Friend Shared Function ItemDataColumns(groupCaption As String, exclude As IEnumerable(Of String)) As List(Of SilaImportColumnDefinition)
+    Friend Shared Function ItemDataColumns(groupCaption As String, exclude As IEnumerable(Of String)) As List(Of VelratoImportColumnDefinition)
         ' A Nothing exclude list means nothing is excluded. Field names are matched ignoring
         ' case.
         Dim banned As New HashSet(Of String)(If(exclude, System.Linq.Enumerable.Empty(Of String)()), StringComparer.OrdinalIgnoreCase)
         ' The definitions are built fresh on every call, so setting OptionalGroup below does
         ' not leak between callers.
-        Dim all As New List(Of SilaImportColumnDefinition) From {
-            New SilaImportColumnDefinition("ItemSar", "السعر الأول", SilaImportColumnType.Decimal, False, New String() {"سعر البيع"}),
-            New SilaImportColumnDefinition("ItemSarJ", "السعر الثاني", SilaImportColumnType.Decimal, False, New String() {"سعر الجملة"}),
-            New SilaImportColumnDefinition("ItemSarJJ", "السعر الثالث", SilaImportColumnType.Decimal, False, New String() {"ItemSarJJ"}),
-            New SilaImportColumnDefinition("ItemCost", "سعر التكلفة", SilaImportColumnType.Decimal, False, New String() {"التكلفة", "Cost"}),
-            New SilaImportColumnDefinition("GroupName", "المجموعة", SilaImportColumnType.Text, False, New String() {"اسم المجموعة", "ItemFilterGroup", "ItemGroup", "Group"}),
-            New SilaImportColumnDefinition("ClassificationName", "التصنيف", SilaImportColumnType.Text, False, New String() {"اسم التصنيف", "ItemFilterClassification", "ItemAltasnef", "Classification"}),
-            New SilaImportColumnDefinition("ItemType", "نوع الصنف", SilaImportColumnType.Text, False, New String() {"Item Type"}) With {.Width = 110},
-            New SilaImportColumnDefinition("ItemHasSlahia", "يتبع الصلاحية", SilaImportColumnType.YesNo, False, New String() {"له صلاحية", "بتاريخ الصلاحية"}) With {.Width = 110},
-            New SilaImportColumnDefinition("ItemHasSerialNumber", "بالرقم التسلسلي", SilaImportColumnType.YesNo, False, New String() {"له رقم تسلسلي", "يتبع رقما تسلسليا"}) With {.Width = 110},
-            New SilaImportColumnDefinition("ItemMadeYear", "سنة الصنع", SilaImportColumnType.Text, False, New String() {"سنة التصنيع", "Made Year"}) With {.Width = 100},
-            New SilaImportColumnDefinition("ItemCurrName", "عملة البيع", SilaImportColumnType.Text, False, New String() {"عملة الصنف"}) With {.Width = 110},
-            New SilaImportColumnDefinition("Unit2Name", "الوحدة 2", SilaImportColumnType.Text, False, New String() {"الوحدة الثانية", "Unit 2"}),
-            New SilaImportColumnDefinition("Unit2Kmia", "عبوة الوحدة 2", SilaImportColumnType.Decimal, False, New String() {"معامل الوحدة 2", "عبوة 2"}),
-            New SilaImportColumnDefinition("Unit2Sar", "سعر الوحدة 2", SilaImportColumnType.Decimal, False, New String() {"سعر 2"}),
-            New SilaImportColumnDefinition("Unit2Barcode", "باركود الوحدة 2", SilaImportColumnType.Text, False, New String() {"باركود 2"}),
-            New SilaImportColumnDefinition("Unit3Name", "الوحدة 3", SilaImportColumnType.Text, False, New String() {"الوحدة الثالثة", "Unit 3"}),
-            New SilaImportColumnDefinition("Unit3Kmia", "عبوة الوحدة 3", SilaImportColumnType.Decimal, False, New String() {"معامل الوحدة 3", "عبوة 3"}),
-            New SilaImportColumnDefinition("Unit3Sar", "سعر الوحدة 3", SilaImportColumnType.Decimal, False, New String() {"سعر 3"}),
-            New SilaImportColumnDefinition("Unit3Barcode", "باركود الوحدة 3", SilaImportColumnType.Text, False, New String() {"باركود 3"}),
-            New SilaImportColumnDefinition("ExtraBarcodes", "باركودات إضافية", SilaImportColumnType.Text, False, New String() {"باركود إضافي"}) With {.Width = 180},
-            New SilaImportColumnDefinition("ItemMelsavelLow", "حد الطلب", SilaImportColumnType.Decimal, False, New String() {"الحد الأدنى"}),
-            New SilaImportColumnDefinition("ItemAlwasf", "الوصف", SilaImportColumnType.Text, False, New String() {"Description"}),
-            New SilaImportColumnDefinition("ItemPartNumber", "رقم القطعة", SilaImportColumnType.Text, False, New String() {"Part Number"}),
-            New SilaImportColumnDefinition("ItemModel", "الموديل", SilaImportColumnType.Text, False, New String() {"Model"}),
-            New SilaImportColumnDefinition("ItemSecondName", "الاسم التجاري", SilaImportColumnType.Text, False, New String() {"الاسم الثاني"}),
-            New SilaImportColumnDefinition("ItemStoreName", "مكان التخزين", SilaImportColumnType.Text, False, New String() {"الرف"}),
-            New SilaImportColumnDefinition("ItemNote", "بيانات إضافية", SilaImportColumnType.Text, False, New String() {"ملاحظات الصنف"}),
-            New SilaImportColumnDefinition("HideItem", "مخفي", SilaImportColumnType.YesNo, False, New String() {"إخفاء الصنف"}) With {.Width = 80},
-            New SilaImportColumnDefinition("ItemStopPay", "ممنوع البيع", SilaImportColumnType.YesNo, False, New String() {"إيقاف البيع"}) With {.Width = 90}
+        Dim all As New List(Of VelratoImportColumnDefinition) From {
+            New VelratoImportColumnDefinition("ItemSar", "السعر الأول", SilaImportColumnType.Decimal, False, New String() {"سعر البيع"}),
+            New VelratoImportColumnDefinition("ItemSarJ", "السعر الثاني", SilaImportColumnType.Decimal, False, New String() {"سعر الجملة"}),
+            New VelratoImportColumnDefinition("ItemSarJJ", "السعر الثالث", SilaImportColumnType.Decimal, False, New String() {"ItemSarJJ"}),
+            New VelratoImportColumnDefinition("ItemCost", "سعر التكلفة", SilaImportColumnType.Decimal, False, New String() {"التكلفة", "Cost"}),
+            New VelratoImportColumnDefinition("GroupName", "المجموعة", SilaImportColumnType.Text, False, New String() {"اسم المجموعة", "ItemFilterGroup", "ItemGroup", "Group"}),
+            New VelratoImportColumnDefinition("ClassificationName", "التصنيف", SilaImportColumnType.Text, False, New String() {"اسم التصنيف", "ItemFilterClassification", "ItemAltasnef", "Classification"}),
+            New VelratoImportColumnDefinition("ItemType", "نوع الصنف", SilaImportColumnType.Text, False, New String() {"Item Type"}) With {.Width = 110},
+            New VelratoImportColumnDefinition("ItemHasSlahia", "يتبع الصلاحية", SilaImportColumnType.YesNo, False, New String() {"له صلاحية", "بتاريخ الصلاحية"}) With {.Width = 110},
+            New VelratoImportColumnDefinition("ItemHasSerialNumber", "بالرقم التسلسلي", SilaImportColumnType.YesNo, False, New String() {"له رقم تسلسلي", "يتبع رقما تسلسليا"}) With {.Width = 110},
+            New VelratoImportColumnDefinition("ItemMadeYear", "سنة الصنع", SilaImportColumnType.Text, False, New String() {"سنة التصنيع", "Made Year"}) With {.Width = 100},
+            New VelratoImportColumnDefinition("ItemCurrName", "عملة البيع", SilaImportColumnType.Text, False, New String() {"عملة الصنف"}) With {.Width = 110},
+            New VelratoImportColumnDefinition("Unit2Name", "الوحدة 2", SilaImportColumnType.Text, False, New String() {"الوحدة الثانية", "Unit 2"}),
+            New VelratoImportColumnDefinition("Unit2Kmia", "عبوة الوحدة 2", SilaImportColumnType.Decimal, False, New String() {"معامل الوحدة 2", "عبوة 2"}),
+            New VelratoImportColumnDefinition("Unit2Sar", "سعر الوحدة 2", SilaImportColumnType.Decimal, False, New String() {"سعر 2"}),
+            New VelratoImportColumnDefinition("Unit2Barcode", "باركود الوحدة 2", SilaImportColumnType.Text, False, New String() {"باركود 2"}),
+            New VelratoImportColumnDefinition("Unit3Name", "الوحدة 3", SilaImportColumnType.Text, False, New String() {"الوحدة الثالثة", "Unit 3"}),
+            New VelratoImportColumnDefinition("Unit3Kmia", "عبوة الوحدة 3", SilaImportColumnType.Decimal, False, New String() {"معامل الوحدة 3", "عبوة 3"}),
+            New VelratoImportColumnDefinition("Unit3Sar", "سعر الوحدة 3", SilaImportColumnType.Decimal, False, New String() {"سعر 3"}),
+            New VelratoImportColumnDefinition("Unit3Barcode", "باركود الوحدة 3", SilaImportColumnType.Text, False, New String() {"باركود 3"}),
+            New VelratoImportColumnDefinition("ExtraBarcodes", "باركودات إضافية", SilaImportColumnType.Text, False, New String() {"باركود إضافي"}) With {.Width = 180},
+            New VelratoImportColumnDefinition("ItemMelsavelLow", "حد الطلب", SilaImportColumnType.Decimal, False, New String() {"الحد الأدنى"}),
+            New VelratoImportColumnDefinition("ItemAlwasf", "الوصف", SilaImportColumnType.Text, False, New String() {"Description"}),
+            New VelratoImportColumnDefinition("ItemPartNumber", "رقم القطعة", SilaImportColumnType.Text, False, New String() {"Part Number"}),
+            New VelratoImportColumnDefinition("ItemModel", "الموديل", SilaImportColumnType.Text, False, New String() {"Model"}),
+            New VelratoImportColumnDefinition("ItemSecondName", "الاسم التجاري", SilaImportColumnType.Text, False, New String() {"الاسم الثاني"}),
+            New VelratoImportColumnDefinition("ItemStoreName", "مكان التخزين", SilaImportColumnType.Text, False, New String() {"الرف"}),
+            New VelratoImportColumnDefinition("ItemNote", "بيانات إضافية", SilaImportColumnType.Text, False, New String() {"ملاحظات الصنف"}),
+            New VelratoImportColumnDefinition("HideItem", "مخفي", SilaImportColumnType.YesNo, False, New String() {"إخفاء الصنف"}) With {.Width = 80},
+            New VelratoImportColumnDefinition("ItemStopPay", "ممنوع البيع", SilaImportColumnType.YesNo, False, New String() {"إيقاف البيع"}) With {.Width = 90}
         }
 
-        Dim result As New List(Of SilaImportColumnDefinition)
+        Dim result As New List(Of VelratoImportColumnDefinition)
         For Each c In all
             If Not banned.Contains(c.FieldName) Then
                 ' A Nothing or blank caption leaves OptionalGroup empty, and HasItemData then
@@ -67,7 +67,7 @@ Friend NotInheritable Class SilaImportNewItemSupport
     ''' <summary>
     ''' Only columns that carry an optional group count as item data.
     ''' </summary>
-    Friend Shared Function HasItemData(row As SilaImportRow, columns As IEnumerable(Of SilaImportColumnDefinition)) As Boolean
+    Friend Shared Function HasItemData(row As SilaImportRow, columns As IEnumerable(Of VelratoImportColumnDefinition)) As Boolean
         For Each col In columns
             If col.OptionalGroup <> "" AndAlso row.HasValue(col.FieldName) Then Return True
         Next
@@ -113,7 +113,7 @@ Friend NotInheritable Class SilaImportNewItemSupport
         Return True
     End Function
 
-    Friend Shared Sub ValidateItemData(row As SilaImportRow, context As SilaImportHostContext, defaultUnitName As String)
+    Friend Shared Sub ValidateItemData(row As SilaImportRow, context As VelratoImportHostContext, defaultUnitName As String)
         Dim itemType As Integer
 
         If row.HasValue("ItemType") AndAlso Not TryItemType(row.GetText("ItemType"), itemType) Then
@@ -344,7 +344,7 @@ Friend NotInheritable Class SilaImportNewItemSupport
     ''' well, even though validation already flags negatives. ItemSar sets both the stored value
     ''' and UnitSalePrice.
     ''' </summary>
-    Friend Shared Sub ApplyItemData(request As SilaItemCreationRequest, row As SilaImportRow, context As SilaImportHostContext, currencies As Dictionary(Of String, Long))
+    Friend Shared Sub ApplyItemData(request As VelratoItemCreationRequest, row As SilaImportRow, context As VelratoImportHostContext, currencies As Dictionary(Of String, Long))
         Dim values = request.AdditionalItemValues
 
         For Each field In {"ItemAlwasf", "ItemPartNumber", "ItemModel", "ItemSecondName", "ItemStoreName", "ItemNote"}
@@ -392,7 +392,7 @@ Friend NotInheritable Class SilaImportNewItemSupport
 
             If unitName = "" Then Continue For
 
-            request.AdditionalUnits.Add(New SilaItemUnitRequest() With {
+            request.AdditionalUnits.Add(New VelratoItemUnitRequest() With {
                 .UnitName = unitName,
                 .UnitKmia = row.GetDecimal("Unit" & idx & "Kmia", 0D),
                 .UnitSar = Math.Max(0D, row.GetDecimal("Unit" & idx & "Sar", 0D)),
@@ -423,7 +423,7 @@ Friend NotInheritable Class SilaImportNewItemSupport
         Return "ItemName"
     End Function
 
-    Friend Shared Sub AddNewItemPreview(rows As IList(Of SilaImportRow), connection As SqlConnection, context As SilaImportHostContext, preview As SilaImportLookupPreview, policy As SilaImportNewItemPolicy)
+    Friend Shared Sub AddNewItemPreview(rows As IList(Of SilaImportRow), connection As SqlConnection, context As VelratoImportHostContext, preview As SilaImportLookupPreview, policy As SilaImportNewItemPolicy)
         If rows.Count = 0 Then Return
 
         Dim candidates As New List(Of SilaImportRow)
@@ -762,7 +762,7 @@ Friend NotInheritable Class SilaImportNewItemSupport
     ''' PriceIsCost, a price of 12 gives ItemCost 12 and ItemSar 0. Otherwise ItemSar is 12 and
     ''' ItemCost is 0. UnitSalePrice follows ItemSar.
     ''' </summary>
-    Friend Shared Function BuildNewItemRequest(row As SilaImportRow, categoryID As Long, context As SilaImportHostContext, policy As SilaImportNewItemPolicy, currencies As Dictionary(Of String, Long)) As SilaItemCreationRequest
+    Friend Shared Function BuildNewItemRequest(row As SilaImportRow, categoryID As Long, context As VelratoImportHostContext, policy As SilaImportNewItemPolicy, currencies As Dictionary(Of String, Long)) As VelratoItemCreationRequest
         Dim salePrice = If(policy.PriceField <> "" AndAlso row.HasValue(policy.PriceField), Math.Max(0D, row.GetDecimal(policy.PriceField, 0D)), 0D)
         Dim costPrice = If(policy.CostField <> "" AndAlso row.HasValue(policy.CostField), Math.Max(0D, row.GetDecimal(policy.CostField, 0D)), 0D)
         Dim values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
@@ -774,7 +774,7 @@ Friend NotInheritable Class SilaImportNewItemSupport
             {"ItemStopHaraka", 0}
         }
 
-        Dim request As New SilaItemCreationRequest() With {
+        Dim request As New VelratoItemCreationRequest() With {
             .ItemName = row.GetText("ItemName"),
             .ItemCode = row.GetText("ItemCode"),
             .ItemCategoryID = If(categoryID > 0, categoryID, CType(Nothing, Long?)),

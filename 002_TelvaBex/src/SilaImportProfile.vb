@@ -62,11 +62,11 @@ Public MustInherit Class SilaImportProfile
     End Property
 
     ''' <summary>The declared columns, including ignored ones.</summary>
-    Public MustOverride ReadOnly Property Columns As IList(Of SilaImportColumnDefinition)
+    Public MustOverride ReadOnly Property Columns As IList(Of VelratoImportColumnDefinition)
 
     ''' <summary>Declared columns with the ignored ones filtered out.</summary>
-    Public Overridable Function VisibleColumns() As IList(Of SilaImportColumnDefinition)
-        Dim result As New List(Of SilaImportColumnDefinition)
+    Public Overridable Function VisibleColumns() As IList(Of VelratoImportColumnDefinition)
+        Dim result As New List(Of VelratoImportColumnDefinition)
         ' The list is rebuilt on every call. ValidateRow calls this once per row, so a costly
         ' Columns getter is paid once per row too.
         For Each definition In Columns
@@ -101,19 +101,19 @@ Public MustInherit Class SilaImportProfile
     End Function
 
     ''' <summary>Scans the rows and lists the lookup values the save would create.</summary>
-    Public MustOverride Function ResolveLookups(rows As IList(Of SilaImportRow), context As SilaImportHostContext) As SilaImportLookupPreview
+    Public MustOverride Function ResolveLookups(rows As IList(Of SilaImportRow), context As VelratoImportHostContext) As SilaImportLookupPreview
 
     ''' <summary>Saves the (filtered, resolved) rows.</summary>
     Public MustOverride Function SaveAsync(request As SilaImportSaveRequest) As Task(Of SilaImportSaveResult)
 
     ''' <summary>Optional batch hook for cross-row checks. Default: does nothing.</summary>
-    Public Overridable Sub ValidateBatch(rows As IList(Of SilaImportRow), context As SilaImportHostContext)
+    Public Overridable Sub ValidateBatch(rows As IList(Of SilaImportRow), context As VelratoImportHostContext)
     End Sub
 
     ''' <summary>Optional per-row hook. The default flags required-but-empty cells
     ''' and cells that fail to parse as their column type, and stores the parsed
     ''' values on the row; types without a parser skip the parse test.</summary>
-    Public Overridable Sub ValidateRow(row As SilaImportRow, context As SilaImportHostContext)
+    Public Overridable Sub ValidateRow(row As SilaImportRow, context As VelratoImportHostContext)
         ' Only visible columns are checked, so an ignored column never raises an error, even when
         ' it is marked Required.
         For Each definition In VisibleColumns()

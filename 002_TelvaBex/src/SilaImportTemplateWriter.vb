@@ -25,7 +25,7 @@ Public NotInheritable Class SilaImportTemplateWriter
         If profile Is Nothing Then Throw New ArgumentNullException(NameOf(profile))
         If String.IsNullOrWhiteSpace(path) Then Throw New ArgumentException("حدد مسار ملف Excel.", NameOf(path))
 
-        Dim columns As New List(Of SilaImportColumnDefinition)
+        Dim columns As New List(Of VelratoImportColumnDefinition)
         For Each column In profile.VisibleColumns()
             Dim group = (If(column.OptionalGroup, "")).Trim()
             ' A column is dropped only when its trimmed group is non-empty and listed in
@@ -64,7 +64,7 @@ Public NotInheritable Class SilaImportTemplateWriter
             CType(dataRange, Formatting).Alignment.Vertical = SpreadsheetVerticalAlignment.Center
 
             For index = 0 To lastColumn
-                Dim definition As SilaImportColumnDefinition = columns(index)
+                Dim definition As VelratoImportColumnDefinition = columns(index)
                 Dim headerText = definition.Caption & If(definition.Required, " *", "")
                 CType(sheet(0, index), CellRange).Value = headerText
                 ' Caption-based width versus configured width divided by 7, clamped to 14–48. For

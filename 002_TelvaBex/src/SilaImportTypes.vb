@@ -182,7 +182,7 @@ Public NotInheritable Class SilaImportSaveRequest
     Public Property Preview As SilaImportLookupPreview
     Public Property CreateMissingLookupsConfirmed As Boolean
     Public Property ContinueOnWarnings As Boolean
-    Public Property Context As SilaImportHostContext
+    Public Property Context As VelratoImportHostContext
     Public Property Progress As IProgress(Of String)
     Public Property Cancellation As CancellationToken
     Public Property SkippedCount As Integer

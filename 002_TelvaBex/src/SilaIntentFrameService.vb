@@ -91,18 +91,18 @@ Public NotInheritable Class SilaIntentFrameService
             ' The intent filter carries the expanded synonyms as contains_any, while the plan
             ' filter keeps only the single term as a contains filter.
             frame.Filters.Add(New SilaIntentFilter() With {.Field = "item_name", .Operator = "contains_any", .Value = itemText, .Values = ExpandSimpleItemTerms(itemText)})
-            plan.Filters.Add(New SilaPlanFilter() With {.Field = "item_name", .Operator = "contains", .Value = itemText})
+            plan.Filters.Add(New VelratoPlanFilter() With {.Field = "item_name", .Operator = "contains", .Value = itemText})
         End If
 
         Dim balanceOperator As String = ""
         Dim balanceValue As String = ""
         If TryExtractBalanceFilter(normalizedText, balanceOperator, balanceValue) Then
             frame.Filters.Add(New SilaIntentFilter() With {.Field = "item_balance", .Operator = balanceOperator, .Value = balanceValue})
-            plan.Filters.Add(New SilaPlanFilter() With {.Field = "item_balance", .Operator = balanceOperator, .Value = balanceValue})
+            plan.Filters.Add(New VelratoPlanFilter() With {.Field = "item_balance", .Operator = balanceOperator, .Value = balanceValue})
         End If
 
         ' Lists are always sorted by item name in ascending order.
-        plan.Sort.Add(New SilaPlanSort() With {.Field = "item_name", .Direction = "asc"})
+        plan.Sort.Add(New VelratoPlanSort() With {.Field = "item_name", .Direction = "asc"})
         Return New SilaIntentFrameBuildResult() With {.Frame = frame, .Plan = plan}
     End Function
 
@@ -203,7 +203,7 @@ Public NotInheritable Class SilaIntentFrameService
             frame.OutputPreference = If(plan.OutputPreference, "auto")
 
             If plan.Filters IsNot Nothing Then
-                For Each filter As SilaPlanFilter In plan.Filters
+                For Each filter As VelratoPlanFilter In plan.Filters
                     If filter Is Nothing Then Continue For
                     frame.Filters.Add(New SilaIntentFilter() With {
                         .Field = If(filter.Field, ""),
@@ -224,7 +224,7 @@ Public NotInheritable Class SilaIntentFrameService
         Return frame
     End Function
 
-    Private Shared Sub CopyPlanEntity(ByVal frame As SilaIntentFrame, ByVal entityType As String, ByVal entityRef As SilaEntityRef)
+    Private Shared Sub CopyPlanEntity(ByVal frame As SilaIntentFrame, ByVal entityType As String, ByVal entityRef As VelratoEntityRef)
         If frame Is Nothing OrElse entityRef Is Nothing OrElse Not entityRef.HasUserValue() Then Return
         frame.Entities.Add(New SilaIntentEntity() With {.Type = entityType, .Text = If(entityRef.Text, ""), .Id = entityRef.Id, .Name = If(entityRef.Name, ""), .Required = False})
     End Sub

@@ -75,7 +75,7 @@ Public NotInheritable Class SilaInventoryCountService
             OrElse String.Equals(t, PendingQuantity, StringComparison.OrdinalIgnoreCase)
     End Function
 
-    Public Shared Function TryProcessItemsInput(chatId As Long, payload As SilaInvoiceItemInputPayload, logContext As SilaAiLogContext, ByRef result As SilaProcessResult) As Boolean
+    Public Shared Function TryProcessItemsInput(chatId As Long, payload As VelratoInvoiceItemInputPayload, logContext As SilaAiLogContext, ByRef result As SilaProcessResult) As Boolean
         result = Nothing
 
         Dim pending As SilaPendingPlanSession = Nothing
@@ -340,7 +340,7 @@ Public NotInheritable Class SilaInventoryCountService
     ''' The user's next message or pick resumes from there through TryContinuePendingDraft or
     ''' ProcessDraftPick.
     ''' </summary>
-    Private Shared Function ContinueDraft(chatId As Long, draft As SilaInventoryCountDraft, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function ContinueDraft(chatId As Long, draft As VelratoInventoryCountDraft, logContext As SilaAiLogContext) As SilaProcessResult
         If draft Is Nothing Then Return SilaProcessResult.CreateFailure("تعذر تجهيز مسودة الجرد.", "")
 
         ' The id is 12 hex characters. With the longest action name, the callback data
@@ -367,7 +367,7 @@ Public NotInheritable Class SilaInventoryCountService
 
         If draft.StoreId <= 0 Then
             If Not String.IsNullOrWhiteSpace(draft.StoreText) Then
-                Dim resolution = SilaStoreResolver.Resolve(New SilaEntityRef("store") With {.Text = draft.StoreText}, logContext)
+                Dim resolution = SilaStoreResolver.Resolve(New VelratoEntityRef("store") With {.Text = draft.StoreText}, logContext)
                 If resolution IsNot Nothing AndAlso resolution.IsResolved Then
                     draft.StoreId = resolution.ResolvedEntity.Id.GetValueOrDefault()
                     draft.StoreName = If(resolution.ResolvedEntity.Name, "")
@@ -445,8 +445,8 @@ Public NotInheritable Class SilaInventoryCountService
         Return SilaProcessResult.CreateNeedUserPick(BuildConfirmationMessage(draft), BuildConfirmationKeyboard(confirmation.SessionId, logContext), confirmation)
     End Function
 
-    Private Shared Function BuildDraftFromText(chatId As Long, text As String, logContext As SilaAiLogContext) As SilaInventoryCountDraft
-        Dim draft As New SilaInventoryCountDraft With {.ChatId = chatId}
+    Private Shared Function BuildDraftFromText(chatId As Long, text As String, logContext As SilaAiLogContext) As VelratoInventoryCountDraft
+        Dim draft As New VelratoInventoryCountDraft With {.ChatId = chatId}
         draft.OriginalText = text & ""
         draft.SessionId = Guid.NewGuid().ToString("N").Substring(0, 12)
         Dim raw = (text & "").Trim()
@@ -456,7 +456,7 @@ Public NotInheritable Class SilaInventoryCountService
         Return draft
     End Function
 
-    Private Shared Sub AddExtractedItemsToDraft(draft As SilaInventoryCountDraft, extracted As SilaInvoiceItemInputExtractionResult, logContext As SilaAiLogContext, trustStructuredQuantity As Boolean)
+    Private Shared Sub AddExtractedItemsToDraft(draft As VelratoInventoryCountDraft, extracted As VelratoInvoiceItemInputExtractionResult, logContext As SilaAiLogContext, trustStructuredQuantity As Boolean)
         If draft Is Nothing OrElse extracted Is Nothing OrElse extracted.StructuredItems Is Nothing Then Return
 
         For Each item In extracted.StructuredItems
@@ -465,7 +465,7 @@ Public NotInheritable Class SilaInventoryCountService
             If itemText = "" Then itemText = (item.Description & "").Trim()
             If itemText = "" Then Continue For
 
-            Dim line As New SilaInventoryCountLineDraft
+            Dim line As New VelratoInventoryCountLineDraft
             line.LineIndex = draft.Lines.Count
             line.RawText = If(item.SourceLine, itemText)
             line.ItemText = CleanItemText(itemText)
@@ -480,7 +480,7 @@ Public NotInheritable Class SilaInventoryCountService
         Next
     End Sub
 
-    Private Shared Sub AddTextLinesToDraft(draft As SilaInventoryCountDraft, text As String, logContext As SilaAiLogContext)
+    Private Shared Sub AddTextLinesToDraft(draft As VelratoInventoryCountDraft, text As String, logContext As SilaAiLogContext)
         If draft Is Nothing Then Return
         Dim body = (text & "").Trim()
         If body = "" Then Return
@@ -509,7 +509,7 @@ Public NotInheritable Class SilaInventoryCountService
     ''' no match, the whole text becomes the item and the quantity stays unset. "2,5" is read as
     ''' 2.5.
     ''' </summary>
-    Private Shared Function ParseInventoryLine(rawLine As String) As SilaInventoryCountLineDraft
+    Private Shared Function ParseInventoryLine(rawLine As String) As VelratoInventoryCountLineDraft
         Dim text = SilaCanonicalTerms.NormalizeDigitsToWestern((rawLine & "").Trim())
         ' Leading list numbering such as "1. " or "2)" is removed first so it is not taken as a
         ' quantity.
@@ -518,7 +518,7 @@ Public NotInheritable Class SilaInventoryCountService
         text = Regex.Replace(text, "\s+", " ").Trim()
         If text = "" Then Return Nothing
 
-        Dim line As New SilaInventoryCountLineDraft With {.RawText = rawLine}
+        Dim line As New VelratoInventoryCountLineDraft With {.RawText = rawLine}
 
         Dim m = Regex.Match(text, "^(?<qty>-?\d+(?:[\.,]\d+)?)\s*(?:x|X|\*|×|/)\s*(?<item>.+)$", RegexOptions.IgnoreCase)
         If m.Success Then
@@ -552,9 +552,9 @@ Public NotInheritable Class SilaInventoryCountService
         Return line
     End Function
 
-    Private Shared Function ResolveLineItem(line As SilaInventoryCountLineDraft, storeId As Integer, logContext As SilaAiLogContext) As Boolean
+    Private Shared Function ResolveLineItem(line As VelratoInventoryCountLineDraft, storeId As Integer, logContext As SilaAiLogContext) As Boolean
         If line Is Nothing Then Return False
-        Dim resolution = SilaItemResolver.Resolve(New SilaEntityRef("item") With {.Text = line.ItemText}, logContext)
+        Dim resolution = SilaItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = line.ItemText}, logContext)
         If resolution IsNot Nothing AndAlso resolution.IsResolved Then
             ApplyItemToLine(line, resolution.ResolvedEntity)
             If storeId > 0 Then LoadItemBookState(line, storeId, logContext)
@@ -566,7 +566,7 @@ Public NotInheritable Class SilaInventoryCountService
         Return False
     End Function
 
-    Private Shared Sub ApplyItemToLine(line As SilaInventoryCountLineDraft, itemRef As SilaEntityRef)
+    Private Shared Sub ApplyItemToLine(line As VelratoInventoryCountLineDraft, itemRef As VelratoEntityRef)
         If line Is Nothing OrElse itemRef Is Nothing Then Return
         line.ItemId = itemRef.Id.GetValueOrDefault()
         line.ItemName = If(itemRef.Name, "")
@@ -582,7 +582,7 @@ Public NotInheritable Class SilaInventoryCountService
     ''' DifferenceValue is 15.000. It uses its own connection without a transaction, so SaveDraft
     ''' repeats the balance read under lock.
     ''' </summary>
-    Private Shared Sub LoadItemBookState(line As SilaInventoryCountLineDraft, storeId As Integer, logContext As SilaAiLogContext)
+    Private Shared Sub LoadItemBookState(line As VelratoInventoryCountLineDraft, storeId As Integer, logContext As SilaAiLogContext)
         If line Is Nothing OrElse line.ItemId <= 0 OrElse storeId <= 0 Then Return
 
         Dim connectionString = SilaSqlExecutor.GetConnectionString()
@@ -646,13 +646,13 @@ WHERE ISNULL(i.Del,0)<>1 AND i.ItemID=@item_id"
     ''' qaid, rebuild item balances, then commit. Any exception rolls back everything and is
     ''' rethrown. Account balances are updated only after commit.
     ''' </summary>
-    Private Shared Function SaveDraft(draft As SilaInventoryCountDraft, logContext As SilaAiLogContext) As SilaInventoryCountSaveResult
+    Private Shared Function SaveDraft(draft As VelratoInventoryCountDraft, logContext As SilaAiLogContext) As VelratoInventoryCountSaveResult
         Dim session As SilaTelegramAuthSession = Nothing
         If Not SilaPermissionService.TryGetCurrentSession(session, logContext) OrElse session Is Nothing OrElse session.UserNo <= 0 Then
             Throw New Exception("يجب تسجيل الدخول قبل حفظ الجرد.")
         End If
 
-        Dim result As New SilaInventoryCountSaveResult
+        Dim result As New VelratoInventoryCountSaveResult
         Dim connectionString = SilaSqlExecutor.GetConnectionString()
         Using con As New SqlConnection(connectionString)
             con.Open()
@@ -823,7 +823,7 @@ WHERE ISNULL(i.Del,0)<>1 AND i.ItemID=@item_id"
     ''' with UnitKmia 12 gives Kmia 24, KmiaPay 24 and KmiaShra 0. KmiaJard records the counted
     ''' quantity in base units.
     ''' </summary>
-    Private Shared Sub InsertInventoryLine(con As SqlConnection, tx As SqlTransaction, draft As SilaInventoryCountDraft, saveResult As SilaInventoryCountSaveResult, line As SilaInventoryCountLineDraft, currId As Integer)
+    Private Shared Sub InsertInventoryLine(con As SqlConnection, tx As SqlTransaction, draft As VelratoInventoryCountDraft, saveResult As VelratoInventoryCountSaveResult, line As VelratoInventoryCountLineDraft, currId As Integer)
         Dim unitKmia = If(line.UnitKmia <= 0D, 1D, line.UnitKmia)
         Dim physicalBase = Math.Round(line.PhysicalQty.GetValueOrDefault() * unitKmia, 3)
         Dim diffBase = Math.Round(Math.Abs(line.DifferenceQty) * unitKmia, 3)
@@ -858,7 +858,7 @@ WHERE ISNULL(i.Del,0)<>1 AND i.ItemID=@item_id"
         InsertRow(con, tx, "TblFatoraHaraka", values, "")
     End Sub
 
-    Private Shared Function ShouldCreateInventoryQaid(con As SqlConnection, tx As SqlTransaction, draft As SilaInventoryCountDraft, logContext As SilaAiLogContext) As Boolean
+    Private Shared Function ShouldCreateInventoryQaid(con As SqlConnection, tx As SqlTransaction, draft As VelratoInventoryCountDraft, logContext As SilaAiLogContext) As Boolean
         If draft Is Nothing Then Return False
         If draft.StopFatoraQaid Then Return False
         Dim jardType = LoadProgramSettingInt(con, tx, "TreeJardType", 0)
@@ -872,7 +872,7 @@ WHERE ISNULL(i.Del,0)<>1 AND i.ItemID=@item_id"
     ''' line adds two rows of equal amount: a shortage puts the value in ma on the adjustment
     ''' account and in da on the store account; a surplus puts it the other way round.
     ''' </summary>
-    Private Shared Function InsertInventoryQaid(con As SqlConnection, tx As SqlTransaction, draft As SilaInventoryCountDraft, saveResult As SilaInventoryCountSaveResult, userId As Integer, nowValue As DateTime, currId As Integer, logContext As SilaAiLogContext) As Integer
+    Private Shared Function InsertInventoryQaid(con As SqlConnection, tx As SqlTransaction, draft As VelratoInventoryCountDraft, saveResult As VelratoInventoryCountSaveResult, userId As Integer, nowValue As DateTime, currId As Integer, logContext As SilaAiLogContext) As Integer
         Dim adjustmentAccountId = ResolveAdjustmentAccountId(con, tx, draft)
         ' Without both accounts the entry cannot be balanced, so the whole save is rolled back
         ' instead of storing stock movements without their qaid.
@@ -975,7 +975,7 @@ WHERE ISNULL(i.Del,0)<>1 AND i.ItemID=@item_id"
         InsertRow(con, tx, "TblQaid", values, "")
     End Sub
 
-    Private Shared Sub UpdateInventoryQaidBalanceAfterCommit(saveResult As SilaInventoryCountSaveResult, draft As SilaInventoryCountDraft, logContext As SilaAiLogContext)
+    Private Shared Sub UpdateInventoryQaidBalanceAfterCommit(saveResult As VelratoInventoryCountSaveResult, draft As VelratoInventoryCountDraft, logContext As SilaAiLogContext)
         If saveResult Is Nothing OrElse saveResult.QaidID <= 0 Then Return
         If draft IsNot Nothing AndAlso draft.SkipSetItemOrHesabMelsavel Then Return
 
@@ -1044,7 +1044,7 @@ WHERE h.ItemID=@item_id
         End Using
     End Function
 
-    Private Shared Function GenerateInventoryCountPdf(draft As SilaInventoryCountDraft, saveResult As SilaInventoryCountSaveResult, logContext As SilaAiLogContext, ByRef failureMessage As String) As SilaPdfExportResult
+    Private Shared Function GenerateInventoryCountPdf(draft As VelratoInventoryCountDraft, saveResult As VelratoInventoryCountSaveResult, logContext As SilaAiLogContext, ByRef failureMessage As String) As SilaPdfExportResult
         failureMessage = ""
         Try
             Dim report As New SilaGenericTableReport
@@ -1096,7 +1096,7 @@ WHERE h.ItemID=@item_id
         End Try
     End Function
 
-    Private Shared Function BuildConfirmationMessage(draft As SilaInventoryCountDraft) As String
+    Private Shared Function BuildConfirmationMessage(draft As VelratoInventoryCountDraft) As String
         Dim sb As New StringBuilder
         sb.AppendLine("سيتم حفظ التسوية الجردية:")
         sb.AppendLine()
@@ -1139,7 +1139,7 @@ WHERE h.ItemID=@item_id
     ''' is 1. Every line needs a resolved item and a count of zero or more, a unit factor and base
     ''' cost above zero, and no expiry tracking. At least one line must differ from book.
     ''' </summary>
-    Private Shared Function ValidateDraftForSave(draft As SilaInventoryCountDraft, ByRef message As String) As Boolean
+    Private Shared Function ValidateDraftForSave(draft As VelratoInventoryCountDraft, ByRef message As String) As Boolean
         message = ""
         If draft Is Nothing Then
             message = "مسودة الجرد غير متاحة."
@@ -1241,7 +1241,7 @@ WHERE h.ItemID=@item_id
         Return False
     End Function
 
-    Private Shared Function IsImagePayload(payload As SilaInvoiceItemInputPayload) As Boolean
+    Private Shared Function IsImagePayload(payload As VelratoInvoiceItemInputPayload) As Boolean
         If payload Is Nothing Then Return False
         Dim st = (payload.SourceType & "").Trim().ToLowerInvariant()
         If st = "photo" OrElse st = "image" Then Return True
@@ -1254,7 +1254,7 @@ WHERE h.ItemID=@item_id
     ''' Voice and audio are not treated as attachments, so quantities extracted from them must show
     ''' quantity evidence.
     ''' </summary>
-    Private Shared Function IsAttachmentPayload(payload As SilaInvoiceItemInputPayload) As Boolean
+    Private Shared Function IsAttachmentPayload(payload As VelratoInvoiceItemInputPayload) As Boolean
         If payload Is Nothing Then Return False
         Dim st = (payload.SourceType & "").Trim().ToLowerInvariant()
         If st = "voice" OrElse st = "audio" OrElse st = "document_audio" Then Return False
@@ -1309,7 +1309,7 @@ ORDER BY SheetName, SheetID"
     ''' The sheet's default store and cost center fill only empty values and never override a choice
     ''' already made. The skip flag is set by either the sheet or the program setting.
     ''' </summary>
-    Private Shared Sub ApplySheet(draft As SilaInventoryCountDraft, row As DataRow)
+    Private Shared Sub ApplySheet(draft As VelratoInventoryCountDraft, row As DataRow)
         draft.SheetId = SafeRowInt(row, "SheetID")
         draft.SheetName = SafeRowString(row, "SheetName")
         draft.SheetTblNoName = SafeRowString(row, "TblNoName")
@@ -1331,11 +1331,11 @@ ORDER BY SheetName, SheetID"
         End If
     End Sub
 
-    Private Shared Function BuildSheetOptions(dt As DataTable) As List(Of SilaSuggestionOption)
-        Dim list As New List(Of SilaSuggestionOption)
+    Private Shared Function BuildSheetOptions(dt As DataTable) As List(Of VelratoSuggestionOption)
+        Dim list As New List(Of VelratoSuggestionOption)
         If dt Is Nothing Then Return list
         For Each dr As DataRow In dt.Rows
-            list.Add(New SilaSuggestionOption() With {
+            list.Add(New VelratoSuggestionOption() With {
                 .EntityType = PendingSheet,
                 .EntityId = SafeRowInt(dr, "SheetID"),
                 .Label = SafeRowString(dr, "SheetName"),
@@ -1345,11 +1345,11 @@ ORDER BY SheetName, SheetID"
         Return list
     End Function
 
-    Private Shared Function BuildStoreOptions(dt As DataTable) As List(Of SilaSuggestionOption)
-        Dim list As New List(Of SilaSuggestionOption)
+    Private Shared Function BuildStoreOptions(dt As DataTable) As List(Of VelratoSuggestionOption)
+        Dim list As New List(Of VelratoSuggestionOption)
         If dt Is Nothing Then Return list
         For Each dr As DataRow In dt.Rows
-            list.Add(New SilaSuggestionOption() With {
+            list.Add(New VelratoSuggestionOption() With {
                 .EntityType = PendingStore,
                 .EntityId = SafeRowInt(dr, "StoreID"),
                 .Label = SafeRowString(dr, "StoreName"),
@@ -1359,23 +1359,23 @@ ORDER BY SheetName, SheetID"
         Return list
     End Function
 
-    Private Shared Function BuildItemOptions(line As SilaInventoryCountLineDraft) As List(Of SilaSuggestionOption)
+    Private Shared Function BuildItemOptions(line As VelratoInventoryCountLineDraft) As List(Of VelratoSuggestionOption)
         If line Is Nothing OrElse String.IsNullOrWhiteSpace(line.CandidateJson) Then
-            Return New List(Of SilaSuggestionOption)
+            Return New List(Of VelratoSuggestionOption)
         End If
         Try
-            Return ConvertOptions(JsonConvert.DeserializeObject(Of List(Of SilaSuggestionOption))(line.CandidateJson), PendingItem)
+            Return ConvertOptions(JsonConvert.DeserializeObject(Of List(Of VelratoSuggestionOption))(line.CandidateJson), PendingItem)
         Catch
-            Return New List(Of SilaSuggestionOption)
+            Return New List(Of VelratoSuggestionOption)
         End Try
     End Function
 
-    Private Shared Function ConvertOptions(options As IEnumerable(Of SilaSuggestionOption), targetEntityType As String) As List(Of SilaSuggestionOption)
-        Dim list As New List(Of SilaSuggestionOption)
+    Private Shared Function ConvertOptions(options As IEnumerable(Of VelratoSuggestionOption), targetEntityType As String) As List(Of VelratoSuggestionOption)
+        Dim list As New List(Of VelratoSuggestionOption)
         If options Is Nothing Then Return list
         For Each opt In options
             If opt Is Nothing OrElse opt.EntityId <= 0 Then Continue For
-            list.Add(New SilaSuggestionOption() With {
+            list.Add(New VelratoSuggestionOption() With {
                 .EntityType = targetEntityType,
                 .EntityId = opt.EntityId,
                 .Label = opt.Label,
@@ -1392,7 +1392,7 @@ ORDER BY SheetName, SheetID"
     ''' The draft is stored as JSON and expires after 15 minutes. The session id stays the same
     ''' across stages, which ProcessInventoryCallback depends on.
     ''' </summary>
-    Private Shared Function SaveDraftSession(chatId As Long, draft As SilaInventoryCountDraft, pendingEntityType As String, options As List(Of SilaSuggestionOption)) As SilaPendingPlanSession
+    Private Shared Function SaveDraftSession(chatId As Long, draft As VelratoInventoryCountDraft, pendingEntityType As String, options As List(Of VelratoSuggestionOption)) As SilaPendingPlanSession
         If draft.SessionId = "" Then draft.SessionId = Guid.NewGuid().ToString("N").Substring(0, 12)
         draft.ChatId = chatId
         Dim session As New SilaPendingPlanSession() With {
@@ -1404,15 +1404,15 @@ ORDER BY SheetName, SheetID"
             .CreatedAt = DateTime.Now,
             .ExpiresAt = DateTime.Now.AddMinutes(15)
         }
-        session.Options = If(options, New List(Of SilaSuggestionOption)())
+        session.Options = If(options, New List(Of VelratoSuggestionOption)())
         SilaAiSessionStore.SavePendingPlan(session)
         Return session
     End Function
 
-    Private Shared Function DeserializeDraft(json As String) As SilaInventoryCountDraft
+    Private Shared Function DeserializeDraft(json As String) As VelratoInventoryCountDraft
         If String.IsNullOrWhiteSpace(json) Then Return Nothing
         Try
-            Return JsonConvert.DeserializeObject(Of SilaInventoryCountDraft)(json)
+            Return JsonConvert.DeserializeObject(Of VelratoInventoryCountDraft)(json)
         Catch
             Return Nothing
         End Try
@@ -1521,7 +1521,7 @@ ORDER BY SheetName, SheetID"
     ''' Lookup order: the sheet's account, then the loaded TreeDr value, then TblTreeStatic. It
     ''' returns 0 when none is set, and the save then aborts.
     ''' </summary>
-    Private Shared Function ResolveAdjustmentAccountId(con As SqlConnection, tx As SqlTransaction, draft As SilaInventoryCountDraft) As Integer
+    Private Shared Function ResolveAdjustmentAccountId(con As SqlConnection, tx As SqlTransaction, draft As VelratoInventoryCountDraft) As Integer
         If draft IsNot Nothing AndAlso draft.AdjustmentAccountId > 0 Then Return draft.AdjustmentAccountId
         Dim globalValue = GetRuntimeTreeStaticValue("TreeID_AjezFaiedStore")
         If globalValue > 0 Then Return globalValue
@@ -1594,13 +1594,13 @@ ORDER BY SheetName, SheetID"
     End Function
 
     Private Shared Function GetNextDocumentNo(con As SqlConnection, tx As SqlTransaction, documentType As Integer, fallbackId As Integer) As String
-        Dim allocated = SilaDocumentNumbering.TryAllocate(con, tx, documentType, Nothing)
+        Dim allocated = VelratoDocumentNumbering.TryAllocate(con, tx, documentType, Nothing)
         If allocated IsNot Nothing Then Return allocated
 
         Using cmd As New SqlCommand("SELECT TOP(1) DocumentNo FROM TblFatora WHERE DocumentType=@document_type ORDER BY FatoraID DESC", con, tx)
             cmd.Parameters.Add(New SqlParameter("@document_type", SqlDbType.Int) With {.Value = documentType})
             Dim value = Convert.ToString(cmd.ExecuteScalar(), CultureInfo.InvariantCulture)
-            value = SilaDocumentNumbering.LastSkippingMarked(con, tx, documentType, value, 0)
+            value = VelratoDocumentNumbering.LastSkippingMarked(con, tx, documentType, value, 0)
             Dim nextSerial = GetNextSerial(value)
             If nextSerial <> "" Then Return nextSerial
         End Using
@@ -1655,7 +1655,7 @@ ORDER BY SheetName, SheetID"
         End Try
     End Function
 
-    Private Shared Sub WriteInventoryHistory(draft As SilaInventoryCountDraft, saveResult As SilaInventoryCountSaveResult, logContext As SilaAiLogContext)
+    Private Shared Sub WriteInventoryHistory(draft As VelratoInventoryCountDraft, saveResult As VelratoInventoryCountSaveResult, logContext As SilaAiLogContext)
         Dim text = "جرد مخزون عبر الذكاء الاصطناعي سيلا من Telegram: الدفتر [" & draft.SheetId.ToString(CultureInfo.InvariantCulture) & " - " & draft.SheetName &
                    "] المخزن [" & FormatCodeName(draft.StoreId.ToString(CultureInfo.InvariantCulture), draft.StoreName) &
                    "] عدد الأصناف [" & saveResult.LineCount.ToString(CultureInfo.InvariantCulture) &
@@ -1663,7 +1663,7 @@ ORDER BY SheetName, SheetID"
         SilaUserHistoryService.WriteTelegramHistory(saveResult.DocumentType, saveResult.FatoraID, "جرد مخزون Telegram AI", text, logContext)
     End Sub
 
-    Private Shared Function DistinctItemIds(draft As SilaInventoryCountDraft) As List(Of Integer)
+    Private Shared Function DistinctItemIds(draft As VelratoInventoryCountDraft) As List(Of Integer)
         Dim ids As New List(Of Integer)
         If draft Is Nothing OrElse draft.Lines Is Nothing Then Return ids
         For Each line In draft.Lines
@@ -1676,11 +1676,11 @@ ORDER BY SheetName, SheetID"
     ''' This is shortage plus surplus, both positive, so it is zero only when every differing line
     ''' has a zero value.
     ''' </summary>
-    Private Shared Function TotalDifferenceValue(draft As SilaInventoryCountDraft) As Decimal
+    Private Shared Function TotalDifferenceValue(draft As VelratoInventoryCountDraft) As Decimal
         Return TotalShortageValue(draft) + TotalSurplusValue(draft)
     End Function
 
-    Private Shared Function TotalShortageValue(draft As SilaInventoryCountDraft) As Decimal
+    Private Shared Function TotalShortageValue(draft As VelratoInventoryCountDraft) As Decimal
         Dim total As Decimal = 0D
         If draft Is Nothing OrElse draft.Lines Is Nothing Then Return total
         For Each line In draft.Lines
@@ -1689,7 +1689,7 @@ ORDER BY SheetName, SheetID"
         Return Math.Round(total, 3)
     End Function
 
-    Private Shared Function TotalSurplusValue(draft As SilaInventoryCountDraft) As Decimal
+    Private Shared Function TotalSurplusValue(draft As VelratoInventoryCountDraft) As Decimal
         Dim total As Decimal = 0D
         If draft Is Nothing OrElse draft.Lines Is Nothing Then Return total
         For Each line In draft.Lines
@@ -1701,7 +1701,7 @@ ORDER BY SheetName, SheetID"
     ''' <summary>
     ''' The 0.0001 tolerance matches the one used when lines are written and displayed.
     ''' </summary>
-    Private Shared Function HasAnyDifference(draft As SilaInventoryCountDraft) As Boolean
+    Private Shared Function HasAnyDifference(draft As VelratoInventoryCountDraft) As Boolean
         If draft Is Nothing OrElse draft.Lines Is Nothing Then Return False
         For Each line In draft.Lines
             If line IsNot Nothing AndAlso Math.Abs(line.DifferenceQty) > 0.0001D Then Return True
@@ -1784,7 +1784,7 @@ ORDER BY SheetName, SheetID"
     ''' <summary>
     ''' When the item has no code, its id is shown in place of the code.
     ''' </summary>
-    Private Shared Function FormatItemLabel(line As SilaInventoryCountLineDraft) As String
+    Private Shared Function FormatItemLabel(line As VelratoInventoryCountLineDraft) As String
         If line Is Nothing Then Return ""
         Dim code = (line.ItemNo & "").Trim()
         If code = "" AndAlso line.ItemId > 0 Then code = line.ItemId.ToString(CultureInfo.InvariantCulture)

@@ -93,7 +93,7 @@ Public NotInheritable Class SilaInventoryMovementReportBuilder
         report.OpeningBalance = Convert.ToDecimal(rawData.ExtendedProperties("SilaNativeInventoryOpening"), CultureInfo.InvariantCulture)
         Dim typeCounters As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
         Dim runningBalance = report.OpeningBalance
-        Dim projectedRawRows As IList(Of SilaInventoryMovementRawRow) = rawRows
+        Dim projectedRawRows As IList(Of VelratoInventoryMovementRawRow) = rawRows
         ' The cap is applied after sorting, so the earliest rows are kept. The balance and totals
         ' then cover only the kept rows, while SourceRowCount still counts every row.
         If report.AppliedRowCap.HasValue AndAlso rawRows.Count > report.AppliedRowCap.Value Then
@@ -187,11 +187,11 @@ Public NotInheritable Class SilaInventoryMovementReportBuilder
         Return report
     End Function
 
-    Private Shared Function ParseRawRows(rawData As DataTable) As List(Of SilaInventoryMovementRawRow)
-        Dim rows As New List(Of SilaInventoryMovementRawRow)()
+    Private Shared Function ParseRawRows(rawData As DataTable) As List(Of VelratoInventoryMovementRawRow)
+        Dim rows As New List(Of VelratoInventoryMovementRawRow)()
 
         For Each row As DataRow In rawData.Rows
-            rows.Add(New SilaInventoryMovementRawRow() With {
+            rows.Add(New VelratoInventoryMovementRawRow() With {
                 .MovementDate = ReadDate(row, "MovementDate"),
                 .SortDocumentDate = ReadDate(row, "SortDocumentDate"),
                 .DocumentId = ReadLong(row, "DocumentId"),
@@ -256,7 +256,7 @@ Public NotInheritable Class SilaInventoryMovementReportBuilder
     ''' A generic request has no single item and yields 0. Otherwise the plan's item id wins, then
     ''' the first row after sorting.
     ''' </summary>
-    Private Shared Function ResolveSelectedItemId(plan As SilaQueryPlan, rawRows As IList(Of SilaInventoryMovementRawRow)) As Integer
+    Private Shared Function ResolveSelectedItemId(plan As SilaQueryPlan, rawRows As IList(Of VelratoInventoryMovementRawRow)) As Integer
         If SilaBusinessRules.IsGenericInventoryMovementRequest(plan) Then
             Return 0
         End If
@@ -271,7 +271,7 @@ Public NotInheritable Class SilaInventoryMovementReportBuilder
     ''' <summary>
     ''' Uses the same precedence as ResolveSelectedItemId, with an empty string in place of 0.
     ''' </summary>
-    Private Shared Function ResolveSelectedItemName(plan As SilaQueryPlan, rawRows As IList(Of SilaInventoryMovementRawRow)) As String
+    Private Shared Function ResolveSelectedItemName(plan As SilaQueryPlan, rawRows As IList(Of VelratoInventoryMovementRawRow)) As String
         If SilaBusinessRules.IsGenericInventoryMovementRequest(plan) Then
             Return ""
         End If
@@ -283,7 +283,7 @@ Public NotInheritable Class SilaInventoryMovementReportBuilder
         Return If(rawRows IsNot Nothing AndAlso rawRows.Count > 0, rawRows(0).ItemName, "")
     End Function
 
-    Private Shared Function ResolveDocumentTypeLabel(rawRow As SilaInventoryMovementRawRow) As String
+    Private Shared Function ResolveDocumentTypeLabel(rawRow As VelratoInventoryMovementRawRow) As String
         If rawRow Is Nothing Then Return ""
         If Not String.IsNullOrWhiteSpace(rawRow.DocumentTypeName) Then Return rawRow.DocumentTypeName
         Return SilaInventoryMovementSemantics.GetEntry(rawRow.CanonicalDocumentType).DisplayName
@@ -292,7 +292,7 @@ Public NotInheritable Class SilaInventoryMovementReportBuilder
     ''' <summary>
     ''' Falls back to the numeric document id when no reference text is given.
     ''' </summary>
-    Private Shared Function ResolveDocumentReference(rawRow As SilaInventoryMovementRawRow) As String
+    Private Shared Function ResolveDocumentReference(rawRow As VelratoInventoryMovementRawRow) As String
         If rawRow Is Nothing Then Return ""
         If Not String.IsNullOrWhiteSpace(rawRow.DocumentReference) Then
             Return rawRow.DocumentReference.Trim()
@@ -304,7 +304,7 @@ Public NotInheritable Class SilaInventoryMovementReportBuilder
     ''' SortDocumentDate is used when the column is present and parses. Otherwise it is MinValue and
     ''' the movement date is used.
     ''' </summary>
-    Private Shared Function GetSortMoment(rawRow As SilaInventoryMovementRawRow) As DateTime
+    Private Shared Function GetSortMoment(rawRow As VelratoInventoryMovementRawRow) As DateTime
         If rawRow Is Nothing Then Return Date.MinValue
         Return If(rawRow.SortDocumentDate > Date.MinValue, rawRow.SortDocumentDate, rawRow.MovementDate)
     End Function

@@ -7,9 +7,9 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                                   sheet As Long,
                                   approved As Boolean,
                                   lastPurchase As Boolean,
-                                  Optional effective As EffectiveReplayContext = Nothing) As SilaInventoryValuationPreview
+                                  Optional effective As EffectiveReplayContext = Nothing) As VelratoInventoryValuationPreview
 
-        Dim result As New SilaInventoryValuationPreview With {.FatoraID = invoice, .DocumentType = sheet, .ProposedApproved = approved}
+        Dim result As New VelratoInventoryValuationPreview With {.FatoraID = invoice, .DocumentType = sheet, .ProposedApproved = approved}
         ' autoCorrect is true only with an effective context, so the later uses of effective under
         ' autoCorrect have one.
         Dim autoCorrect As Boolean = (effective IsNot Nothing AndAlso effective.AutoCorrect)
@@ -305,7 +305,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
             ' Unchanged rows use their stored cost, so NewCost minus OldCost equals the net of the
             ' changes.
             Dim movementRows = manufacturingGroups(DocumentKey(first)).Where(Function(row) L(row, "HideRow") <> 1).ToList()
-            Dim journal As New SilaInventoryValuationJournalChange With {.Invoice = L(first, "FatoraID"), .Sheet = L(first, "SheetID"), .Qaid = L(first, "QaidID"), .FormType = CInt(L(first, "FormType"))}
+            Dim journal As New VelratoInventoryValuationJournalChange With {.Invoice = L(first, "FatoraID"), .Sheet = L(first, "SheetID"), .Qaid = L(first, "QaidID"), .FormType = CInt(L(first, "FormType"))}
             journal.OldCost = Money(movementRows.Sum(Function(row) ExactCostTotal(row)))
             journal.NewCost = Money(movementRows.Sum(Function(row) If(avgCostTotals.ContainsKey(L(row, "IDNumber")), avgCostTotals(L(row, "IDNumber")), ExactCostTotal(row))))
             For Each storeGroup In movementRows.GroupBy(Function(row) L(row, "StoreID"))
@@ -333,7 +333,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                     MarkImmutable(result, effective, result.Values.Values.Where(Function(value) DocumentKey(value.Row) = manufacturingKey).Select(Function(value) value.Row).ToList())
                     Continue For
                 End If
-                Dim manufacturingJournal As New SilaInventoryValuationJournalChange With {.Invoice = L(first, "FatoraID"), .Sheet = L(first, "SheetID"), .Qaid = L(first, "QaidID"), .FormType = 14}
+                Dim manufacturingJournal As New VelratoInventoryValuationJournalChange With {.Invoice = L(first, "FatoraID"), .Sheet = L(first, "SheetID"), .Qaid = L(first, "QaidID"), .FormType = 14}
                 Dim issuesBeforeReview = result.ReviewIssues.Count
                 Dim calculationCompleteBeforeReview = result.EffectiveCalculationComplete
                 ValidateManufacturingJournalPlan(con, tx, manufacturingJournal, manufacturingGroups(manufacturingResult.Key), manufacturingResult.Value, result, frozenHistory, ledger)

@@ -3,12 +3,12 @@ Imports System.Globalization
 
 Partial Public NotInheritable Class SilaInventoryValuationReplayService
 
-    Private Shared Sub AddCalculationBlocker(preview As SilaInventoryValuationPreview, message As String)
+    Private Shared Sub AddCalculationBlocker(preview As VelratoInventoryValuationPreview, message As String)
         preview.EffectiveCalculationComplete = False
         preview.Blockers.Add(message)
     End Sub
 
-    Private Shared Sub EscalateToReview(preview As SilaInventoryValuationPreview, completeBefore As Boolean, issuesBefore As Integer)
+    Private Shared Sub EscalateToReview(preview As VelratoInventoryValuationPreview, completeBefore As Boolean, issuesBefore As Integer)
         ' A blocker raised since the snapshot, with no specific review issue added alongside it,
         ' becomes a generic ambiguous-binding issue. Nothing is added if the preview was already
         ' incomplete before the step.
@@ -63,7 +63,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         Return False
     End Function
 
-    Private Shared Sub MarkImmutable(preview As SilaInventoryValuationPreview, effective As EffectiveReplayContext, docRows As List(Of DataRow))
+    Private Shared Sub MarkImmutable(preview As VelratoInventoryValuationPreview, effective As EffectiveReplayContext, docRows As List(Of DataRow))
         For Each row In docRows
             preview.ImmutableValueIds.Add(L(row, "IDNumber"))
             Dim documentDate = CDate(row("DocumentDate")).Date
@@ -103,7 +103,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         Return "دفتر " & name & " رقم " & invoice.ToString(CultureInfo.InvariantCulture)
     End Function
 
-    Private Shared Sub InitializeImpactTables(preview As SilaInventoryValuationPreview)
+    Private Shared Sub InitializeImpactTables(preview As VelratoInventoryValuationPreview)
         ' Column order must match the positional Rows.Add calls that fill these tables. Adding the
         ' same column name twice throws, so this runs once per preview.
         For Each name In {"MovementID", "SourceFatoraID", "SourceDocumentType", "ItemID", "StoreID"}
@@ -136,7 +136,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         Next
     End Sub
 
-    Private Shared Sub RememberAllocationChange(preview As SilaInventoryValuationPreview,
+    Private Shared Sub RememberAllocationChange(preview As VelratoInventoryValuationPreview,
                                                 sheet As Long, invoice As Long, movement As Long,
                                                 output As Long, contribution As Long, item As Long,
                                                 component As String, oldAmount As Decimal, newAmount As Decimal)
@@ -145,9 +145,9 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         preview.AllocationChanges.Rows.Add(sheet, invoice, movement, output, contribution, item, component, oldAmount, newAmount)
     End Sub
 
-    Private Shared Sub RememberManufacturingAllocationChanges(preview As SilaInventoryValuationPreview,
-                                                              document As SilaManufacturingBatchDocument,
-                                                              calculated As SilaManufacturingBatchCostResult,
+    Private Shared Sub RememberManufacturingAllocationChanges(preview As VelratoInventoryValuationPreview,
+                                                              document As VelratoManufacturingBatchDocument,
+                                                              calculated As VelratoManufacturingBatchCostResult,
                                                               rows As List(Of DataRow))
         For Each output In calculated.Outputs
             ' Single throws unless the output line appears exactly once in the rows and in the
@@ -219,7 +219,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         Next
     End Sub
 
-    Private Shared Sub RememberJournalChanges(preview As SilaInventoryValuationPreview)
+    Private Shared Sub RememberJournalChanges(preview As VelratoInventoryValuationPreview)
         For Each plan In preview.Journals
             If plan.Legs Is Nothing OrElse plan.Legs.Rows.Count = 0 Then Continue For
             For Each leg As DataRow In plan.Legs.Rows
@@ -278,7 +278,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         Next
     End Sub
 
-    Private Shared Function JournalAmountSide(plan As SilaInventoryValuationJournalChange,
+    Private Shared Function JournalAmountSide(plan As VelratoInventoryValuationJournalChange,
                                               leg As DataRow) As String
         Dim role = L(leg, "CostRole")
         ' In form type 14, roles 4 and 6 are debits and every other role is a credit.
@@ -291,7 +291,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
     End Function
 
     'Exact journal currency must follow leg exchange rate unless it was separately calibrated.
-    Private Shared Function JournalCurrencyAmount(plan As SilaInventoryValuationJournalChange,
+    Private Shared Function JournalCurrencyAmount(plan As VelratoInventoryValuationJournalChange,
                                                   leg As DataRow, side As String, amount As Decimal) As Decimal
         Dim sourceRate = N(leg, "CurrSarf")
         If sourceRate <= 0D Then Throw New InvalidOperationException("صرف طرف تكلفة القيد غير صحيح.")
@@ -304,7 +304,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         Return plan.CurrencyAmounts(L(leg, "IDNumber"))
     End Function
 
-    Private Shared Sub ValidateConsumedSources(con As SqlConnection, tx As SqlTransaction, preview As SilaInventoryValuationPreview)
+    Private Shared Sub ValidateConsumedSources(con As SqlConnection, tx As SqlTransaction, preview As VelratoInventoryValuationPreview)
         If Exists(con, tx, "TblFatoraCostSource") Then
             For Each plan In preview.Journals
                 If plan.Legs Is Nothing Then Continue For
@@ -332,7 +332,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
     End Function
 
     Private Shared Sub RememberChange(
-        result As SilaInventoryValuationPreview,
+        result As VelratoInventoryValuationPreview,
         row As DataRow,
         cost As Decimal,
         total As Decimal,

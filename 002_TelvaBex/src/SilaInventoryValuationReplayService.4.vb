@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 Partial Public NotInheritable Class SilaInventoryValuationReplayService
 
 
-    Private Shared Sub DistributeStockLegs(plan As SilaInventoryValuationJournalChange, credits As List(Of DataRow), stockSide As String)
+    Private Shared Sub DistributeStockLegs(plan As VelratoInventoryValuationJournalChange, credits As List(Of DataRow), stockSide As String)
         ' Largest leg first, ties by IDNumber, so the leg that absorbs the rounding remainder is
         ' always the same one. Expects at least one credit row.
         Dim stockRows = credits.OrderByDescending(Function(r) N(r, stockSide)).ThenBy(Function(r) L(r, "IDNumber")).ToList()
@@ -22,13 +22,13 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
         plan.Amounts(L(stockRows(0), "IDNumber")) = remain
     End Sub
 
-    Private Shared Function ReadJournalLegs(con As SqlConnection, tx As SqlTransaction, plan As SilaInventoryValuationJournalChange) As DataTable
+    Private Shared Function ReadJournalLegs(con As SqlConnection, tx As SqlTransaction, plan As VelratoInventoryValuationJournalChange) As DataTable
         ' The Cost* columns start empty and are filled when legs are matched. CostRole 0 means
         ' unmatched, and the role checks skip such rows.
         Return Query(con, tx, "SELECT q.*,CAST(NULL AS bigint) AS CostStoreID,CAST(0 AS int) AS CostRole,CAST(NULL AS bigint) AS CostOutputLineID,CAST(NULL AS nvarchar(8)) AS CostSourceKind,CAST(NULL AS bigint) AS CostSourceLineID FROM dbo.TblQaid q WHERE q.QaidID=@qaid AND q.DocumentID=@invoice AND q.DocumentType=@sheet AND ISNULL(q.Del,0)=0 ORDER BY q.IDNumber", "@qaid", plan.Qaid, "@invoice", plan.Invoice, "@sheet", plan.Sheet)
     End Function
 
-    Private Shared Sub ValidateManufacturingJournalPlan(con As SqlConnection, tx As SqlTransaction, plan As SilaInventoryValuationJournalChange, rows As List(Of DataRow), costs As SilaManufacturingBatchCostResult, preview As SilaInventoryValuationPreview, frozen As FrozenHistory, ledgerRows As DataTable)
+    Private Shared Sub ValidateManufacturingJournalPlan(con As SqlConnection, tx As SqlTransaction, plan As VelratoInventoryValuationJournalChange, rows As List(Of DataRow), costs As VelratoManufacturingBatchCostResult, preview As VelratoInventoryValuationPreview, frozen As FrozenHistory, ledgerRows As DataTable)
         Try
             Dim head = Query(con, tx, "SELECT f.*,n.QaidDon,s.StopFatoraQaid FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType LEFT JOIN dbo.TblQaidNo n ON n.QaidID=f.QaidID WHERE f.FatoraID=@invoice AND f.DocumentType=@sheet", "@invoice", plan.Invoice, "@sheet", plan.Sheet).Rows(0)
             ' A sheet that posts no journal yields an empty leg set and no checks.

@@ -1,7 +1,7 @@
 Option Strict On
 
 Partial Public NotInheritable Class SilaInventoryValuationReplayService
-    Friend Shared Function PreviewEffectiveWithin(con As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, invoice As Long, sheet As Long, approved As Boolean, lastPurchase As Boolean, Optional legacyOnly As Boolean = False) As SilaInventoryValuationPreview
+    Friend Shared Function PreviewEffectiveWithin(con As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, invoice As Long, sheet As Long, approved As Boolean, lastPurchase As Boolean, Optional legacyOnly As Boolean = False) As VelratoInventoryValuationPreview
         ' The preview has to run inside the caller's serializable transaction on this same
         ' connection, so the reads below stay consistent with what is later posted. Anything else
         ' throws before any reads.

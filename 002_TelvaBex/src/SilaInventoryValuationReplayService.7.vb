@@ -197,7 +197,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
                                               invoice As Long,
                                               sheet As Long,
                                               context As EffectiveReplayContext,
-                                              result As SilaInventoryValuationPreview)
+                                              result As VelratoInventoryValuationPreview)
         If context.ZeroCounts.Count = 0 Then Return
         Dim currencyBinding = Query(con, tx, "SELECT CurrID FROM dbo.TblFatora WITH(HOLDLOCK) WHERE FatoraID=@invoice AND DocumentType=@sheet",
                                     "@invoice", invoice, "@sheet", sheet)

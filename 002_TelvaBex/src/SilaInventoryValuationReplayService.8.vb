@@ -170,7 +170,7 @@ Partial Public NotInheritable Class SilaInventoryValuationReplayService
 
     Private Shared Sub ResolveValueOnlyBindings(ByVal con As SqlConnection, ByVal tx As SqlTransaction,
         ByVal invoice As Long, ByVal sheet As Long, ByVal context As EffectiveReplayContext,
-        ByVal result As SilaInventoryValuationPreview)
+        ByVal result As VelratoInventoryValuationPreview)
         Dim decisionRows = Query(con, tx, "SELECT CurrID FROM dbo.TblFatora WITH(HOLDLOCK) WHERE FatoraID=@invoice AND DocumentType=@sheet", "@invoice", invoice, "@sheet", sheet)
         ' Zero when the header is not unique. This makes every binding in this pass fail the
         ' currency check below.

@@ -22,7 +22,7 @@ End Class
     End Class
 
     Public NotInheritable Class SilaManufacturingContributionUiRow
-        Public Property Contribution As SilaManufacturingBatchContribution
+        Public Property Contribution As VelratoManufacturingBatchContribution
         Public Property Product As String
         Public Property RawMaterial As String
         ''' <summary>

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 Partial Public NotInheritable Class SilaInventoryValuationReplayService
-    Friend Shared Sub ApplyPlannedValuesWithin(con As SqlConnection, tx As SqlTransaction, preview As SilaInventoryValuationPreview, costAsLastPurchase As Boolean, userID As Long, invoice As Long, sheet As Long, inPlaceOnly As Boolean, Optional allowLockedJournalRewrite As Boolean = False)
+    Friend Shared Sub ApplyPlannedValuesWithin(con As SqlConnection, tx As SqlTransaction, preview As VelratoInventoryValuationPreview, costAsLastPurchase As Boolean, userID As Long, invoice As Long, sheet As Long, inPlaceOnly As Boolean, Optional allowLockedJournalRewrite As Boolean = False)
         Dim progress = SilaValuationProgress.StartStage("جارٍ ترصيد الحركات اللاحقة", preview.Values.Count)
         ' Sorting by IDNumber makes the rows update in a fixed order.
         For Each v In preview.Values.Values.OrderBy(Function(x) L(x.Row, "IDNumber"))

@@ -111,32 +111,32 @@ Public NotInheritable Class SilaInventoryWorkspaceDataService
     ''' </summary>
     Private Shared Function BuildLowStockColumns() As List(Of SilaWorkspaceGridColumnDefinition)
         Return New List(Of SilaWorkspaceGridColumnDefinition) From { _
-            SilaWorkspaceGridColumnDefinition.Define("ItemName", "الصنف", "TblItem.ItemName", 0, True, False, SilaWorkspaceMetricAvailability.Available, "", "", False), _
-            SilaWorkspaceGridColumnDefinition.Define("ItemBalance", "الرصيد", "SUM(TblStoreItem.StoreMelsavel) within selected store scope", 1, True, False, SilaWorkspaceMetricAvailability.Available, "N2", "Quantity", False), _
-            SilaWorkspaceGridColumnDefinition.Define("ReorderLevel", "حد الطلب", "TblItem.ItemMelsavelLow", 2, True, False, SilaWorkspaceMetricAvailability.Available, "N2", "Quantity", False), _
-            SilaWorkspaceGridColumnDefinition.Define("Shortage", "النقص", "TblItem.ItemMelsavelLow - SUM(TblStoreItem.StoreMelsavel)", 3, True, False, SilaWorkspaceMetricAvailability.Available, "N2", "Quantity", False)}
+            SilaWorkspaceGridColumnDefinition.Define("ItemName", "الصنف", "TblItem.ItemName", 0, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False), _
+            SilaWorkspaceGridColumnDefinition.Define("ItemBalance", "الرصيد", "SUM(TblStoreItem.StoreMelsavel) within selected store scope", 1, True, False, VelratoWorkspaceMetricAvailability.Available, "N2", "Quantity", False), _
+            SilaWorkspaceGridColumnDefinition.Define("ReorderLevel", "حد الطلب", "TblItem.ItemMelsavelLow", 2, True, False, VelratoWorkspaceMetricAvailability.Available, "N2", "Quantity", False), _
+            SilaWorkspaceGridColumnDefinition.Define("Shortage", "النقص", "TblItem.ItemMelsavelLow - SUM(TblStoreItem.StoreMelsavel)", 3, True, False, VelratoWorkspaceMetricAvailability.Available, "N2", "Quantity", False)}
     End Function
 
     ''' <summary>
     ''' Unit follows from kind: Amount uses SystemCurrency and every other kind uses Count.
     ''' </summary>
-    Private Shared Function CreateMetric(ByVal key As String, ByVal caption As String, ByVal value As Decimal, ByVal kind As SilaWorkspaceMetricKind, ByVal sourceExpression As String, ByVal grain As String, Optional ByVal sensitive As Boolean = False, Optional ByVal availability As SilaWorkspaceMetricAvailability = SilaWorkspaceMetricAvailability.Available) As SilaWorkspaceMetric
-        Return New SilaWorkspaceMetric() With {.Key = key, .Caption = caption, .Value = value, .Kind = kind, .Scope = "CurrentStoreScope", .Unit = If(kind = SilaWorkspaceMetricKind.Amount, "SystemCurrency", "Count"), .Sensitive = sensitive, .Availability = availability, .SourceExpression = sourceExpression, .Grain = grain}
+    Private Shared Function CreateMetric(ByVal key As String, ByVal caption As String, ByVal value As Decimal, ByVal kind As VelratoWorkspaceMetricKind, ByVal sourceExpression As String, ByVal grain As String, Optional ByVal sensitive As Boolean = False, Optional ByVal availability As VelratoWorkspaceMetricAvailability = VelratoWorkspaceMetricAvailability.Available) As VelratoWorkspaceMetric
+        Return New VelratoWorkspaceMetric() With {.Key = key, .Caption = caption, .Value = value, .Kind = kind, .Scope = "CurrentStoreScope", .Unit = If(kind = VelratoWorkspaceMetricKind.Amount, "SystemCurrency", "Count"), .Sensitive = sensitive, .Availability = availability, .SourceExpression = sourceExpression, .Grain = grain}
     End Function
     Private Shared Function BuildMovementColumns(Optional ByVal showProject As Boolean = False) As List(Of SilaWorkspaceGridColumnDefinition)
         Dim columns = New List(Of SilaWorkspaceGridColumnDefinition) From { _
-            SilaWorkspaceGridColumnDefinition.Define("RecordID", "المعرف", "TblFatora.FatoraID", -3, False, False, SilaWorkspaceMetricAvailability.Available, "", "", False), _
-            SilaWorkspaceGridColumnDefinition.Define("SheetID", "معرف الدفتر", "TblFatoraHaraka.DocumentType", -2, False, False, SilaWorkspaceMetricAvailability.Available, "", "", False), _
-            SilaWorkspaceGridColumnDefinition.Define("BaseDocumentType", "نوع المستند", "TblSheet.DocumentType", -1, False, False, SilaWorkspaceMetricAvailability.Available, "", "", False), _
-            SilaWorkspaceGridColumnDefinition.Define("DocumentNo", "الرقم", "TblFatora.DocumentNo", 0, True, False, SilaWorkspaceMetricAvailability.Available, "", "", False), _
-            SilaWorkspaceGridColumnDefinition.Define("DocumentDate", "التاريخ", "TblFatora.DocumentDate", 1, True, False, SilaWorkspaceMetricAvailability.Available, "dd/MM/yyyy", "", False), _
-            SilaWorkspaceGridColumnDefinition.Define("DocumentTypeName", "نوع المستند", "TblDocumentType.DocumentTypeName", 2, True, False, SilaWorkspaceMetricAvailability.Available, "", "", False), _
-            SilaWorkspaceGridColumnDefinition.Define("SheetName", "الدفتر", "TblSheet.SheetName", 3, True, False, SilaWorkspaceMetricAvailability.Available, "", "", False), _
-            SilaWorkspaceGridColumnDefinition.Define("ItemName", "الصنف", "COALESCE(TblFatoraHaraka.ItemName,TblItem.ItemName)", 4, True, False, SilaWorkspaceMetricAvailability.Available, "", "", False), _
-            SilaWorkspaceGridColumnDefinition.Define("StoreName", "المخزن", "TblStore.StoreName", 5, True, False, SilaWorkspaceMetricAvailability.Available, "", "", False), _
-            SilaWorkspaceGridColumnDefinition.Define("IncomingQuantity", "الوارد", "TblFatoraHaraka.KmiaShra", 6, True, False, SilaWorkspaceMetricAvailability.Available, "N2", "Quantity", False), _
-            SilaWorkspaceGridColumnDefinition.Define("OutgoingQuantity", "الصادر", "TblFatoraHaraka.KmiaPay", 7, True, False, SilaWorkspaceMetricAvailability.Available, "N2", "Quantity", False)}
-        If showProject Then columns.Add(SilaWorkspaceGridColumnDefinition.Define("ProjectName", "المشروع", "TblProject.ProjectName via TblFatora.ProjectID", 8, True, False, SilaWorkspaceMetricAvailability.Available, "", "", False))
+            SilaWorkspaceGridColumnDefinition.Define("RecordID", "المعرف", "TblFatora.FatoraID", -3, False, False, VelratoWorkspaceMetricAvailability.Available, "", "", False), _
+            SilaWorkspaceGridColumnDefinition.Define("SheetID", "معرف الدفتر", "TblFatoraHaraka.DocumentType", -2, False, False, VelratoWorkspaceMetricAvailability.Available, "", "", False), _
+            SilaWorkspaceGridColumnDefinition.Define("BaseDocumentType", "نوع المستند", "TblSheet.DocumentType", -1, False, False, VelratoWorkspaceMetricAvailability.Available, "", "", False), _
+            SilaWorkspaceGridColumnDefinition.Define("DocumentNo", "الرقم", "TblFatora.DocumentNo", 0, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False), _
+            SilaWorkspaceGridColumnDefinition.Define("DocumentDate", "التاريخ", "TblFatora.DocumentDate", 1, True, False, VelratoWorkspaceMetricAvailability.Available, "dd/MM/yyyy", "", False), _
+            SilaWorkspaceGridColumnDefinition.Define("DocumentTypeName", "نوع المستند", "TblDocumentType.DocumentTypeName", 2, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False), _
+            SilaWorkspaceGridColumnDefinition.Define("SheetName", "الدفتر", "TblSheet.SheetName", 3, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False), _
+            SilaWorkspaceGridColumnDefinition.Define("ItemName", "الصنف", "COALESCE(TblFatoraHaraka.ItemName,TblItem.ItemName)", 4, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False), _
+            SilaWorkspaceGridColumnDefinition.Define("StoreName", "المخزن", "TblStore.StoreName", 5, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False), _
+            SilaWorkspaceGridColumnDefinition.Define("IncomingQuantity", "الوارد", "TblFatoraHaraka.KmiaShra", 6, True, False, VelratoWorkspaceMetricAvailability.Available, "N2", "Quantity", False), _
+            SilaWorkspaceGridColumnDefinition.Define("OutgoingQuantity", "الصادر", "TblFatoraHaraka.KmiaPay", 7, True, False, VelratoWorkspaceMetricAvailability.Available, "N2", "Quantity", False)}
+        If showProject Then columns.Add(SilaWorkspaceGridColumnDefinition.Define("ProjectName", "المشروع", "TblProject.ProjectName via TblFatora.ProjectID", 8, True, False, VelratoWorkspaceMetricAvailability.Available, "", "", False))
         Return columns
     End Function
 
@@ -298,10 +298,10 @@ Public NotInheritable Class SilaInventoryWorkspaceDataService
         If dataSet Is Nothing OrElse index < 0 OrElse index >= dataSet.Tables.Count Then Return New DataTable()
         Return dataSet.Tables(index)
     End Function
-    Public Shared Async Function LoadMovementPageAsync(ByVal context As SilaInventoryWorkspaceContext, ByVal cancellationToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage)
+    Public Shared Async Function LoadMovementPageAsync(ByVal context As SilaInventoryWorkspaceContext, ByVal cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
         ' A null context yields an empty page with index 1 and size 100. Index and size are
         ' clamped to at least 1.
-        Dim page As New SilaWorkspaceMovementPage() With {.PageIndex = Math.Max(1, If(context Is Nothing, 1, context.PageIndex)), .PageSize = Math.Max(1, If(context Is Nothing, 100, context.PageSize))}
+        Dim page As New VelratoWorkspaceMovementPage() With {.PageIndex = Math.Max(1, If(context Is Nothing, 1, context.PageIndex)), .PageSize = Math.Max(1, If(context Is Nothing, 100, context.PageSize))}
         If context Is Nothing Then Return page
         Dim filter As String = BuildMovementFilter(context, "f", "s") + BuildSearchFilter(context.SearchText)
         ' For example, page 3 with size 100 gives rows 201 to 300. Integer arithmetic is checked,
@@ -343,8 +343,8 @@ Public NotInheritable Class SilaInventoryWorkspaceDataService
         Return Await SilaReadOnlyDataLoader.GetCachedDataTableAsync("SilaWorkspace.InventoryStores." + CLng(OBJ.ToDec(User, Nothing)).ToString(CultureInfo.InvariantCulture) + "." + permissionStoreID.ToString(CultureInfo.InvariantCulture) + "." + If(storeChangeAllowed, "1", "0"), sql, 30, cancellationToken)
     End Function
 
-    Public Shared Async Function LoadSnapshotAsync(ByVal context As SilaInventoryWorkspaceContext, ByVal cancellationToken As CancellationToken) As Task(Of SilaInventoryWorkspaceSnapshot)
-        Dim snapshot As New SilaInventoryWorkspaceSnapshot()
+    Public Shared Async Function LoadSnapshotAsync(ByVal context As SilaInventoryWorkspaceContext, ByVal cancellationToken As CancellationToken) As Task(Of VelratoInventoryWorkspaceSnapshot)
+        Dim snapshot As New VelratoInventoryWorkspaceSnapshot()
         If context Is Nothing Then Return snapshot
         Const itemTypeExpression As String = "ISNULL(TRY_CONVERT(int,NULLIF(LTRIM(RTRIM(CONVERT(nvarchar(50),i.ItemType))),N'')),CASE WHEN LTRIM(RTRIM(ISNULL(CONVERT(nvarchar(50),i.ItemType),N''))) IN (N'خدمة',N'خدمية') THEN 1 WHEN LTRIM(RTRIM(ISNULL(CONVERT(nvarchar(50),i.ItemType),N''))) IN (N'إضافات',N'اضافات') THEN 4 ELSE 0 END)"
         Dim itemFilter As String = " ISNULL(i.Del,0)<>1 AND " + itemTypeExpression + " NOT IN (1,4)"
@@ -377,13 +377,13 @@ Public NotInheritable Class SilaInventoryWorkspaceDataService
         snapshot.MetricsErrorMessage = metricsResult.ErrorMessage : snapshot.TrendErrorMessage = trendResult.ErrorMessage : snapshot.LowStockErrorMessage = lowStockResult.ErrorMessage
         ' An empty metrics result reads every count as 0.
         Dim metricsTable = metricsResult.Rows : Dim row = If(metricsTable.Rows.Count = 0, Nothing, metricsTable.Rows(0))
-        snapshot.ItemCount = ReadDecimal(row, "ItemCount") : snapshot.StockedItemCount = ReadDecimal(row, "StockedItemCount") : snapshot.InventoryValue = ReadDecimal(row, "InventoryValue") : snapshot.InventoryValueAvailability = If(context.CanViewAmounts, SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.RestrictedByPermissions) : snapshot.LowStockCount = ReadDecimal(row, "LowStockCount") : snapshot.OutOfStockCount = ReadDecimal(row, "OutOfStockCount") : snapshot.StoreCount = ReadDecimal(row, "StoreCount")
-        snapshot.Metrics.Add(CreateMetric("ItemCount", "عدد الأصناف المخزنية", snapshot.ItemCount, SilaWorkspaceMetricKind.Count, "COUNT(TblItem) for stock item types", "Item", False, SilaWorkspaceMetricAvailability.Available))
-        snapshot.Metrics.Add(CreateMetric("StockedItemCount", "أصناف ذات رصيد", snapshot.StockedItemCount, SilaWorkspaceMetricKind.Count, "COUNT(items) WHERE SUM(TblStoreItem.StoreMelsavel)>0", "Item", False, SilaWorkspaceMetricAvailability.Available))
-        snapshot.Metrics.Add(CreateMetric("InventoryValue", "قيمة المخزون", snapshot.InventoryValue, SilaWorkspaceMetricKind.Amount, "SUM(TblStoreItem.StoreMelsavel * TblItem.ItemCost)", "ItemStoreBalance", True, snapshot.InventoryValueAvailability))
-        snapshot.Metrics.Add(CreateMetric("LowStockCount", "تحت حد الطلب", snapshot.LowStockCount, SilaWorkspaceMetricKind.Count, "COUNT(items) WHERE StoreBalance>0 AND ReorderLevel>0 AND StoreBalance<=ReorderLevel", "Item", False, SilaWorkspaceMetricAvailability.Available))
-        snapshot.Metrics.Add(CreateMetric("OutOfStockCount", "صفرية أو سالبة", snapshot.OutOfStockCount, SilaWorkspaceMetricKind.Count, "COUNT(items) WHERE StoreBalance<=0", "Item", False, SilaWorkspaceMetricAvailability.Available))
-        snapshot.Metrics.Add(CreateMetric("StoreCount", "المخازن الفعلية", snapshot.StoreCount, SilaWorkspaceMetricKind.Count, "COUNT(TblStore) within user store scope", "Store", False, SilaWorkspaceMetricAvailability.Available))
+        snapshot.ItemCount = ReadDecimal(row, "ItemCount") : snapshot.StockedItemCount = ReadDecimal(row, "StockedItemCount") : snapshot.InventoryValue = ReadDecimal(row, "InventoryValue") : snapshot.InventoryValueAvailability = If(context.CanViewAmounts, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.RestrictedByPermissions) : snapshot.LowStockCount = ReadDecimal(row, "LowStockCount") : snapshot.OutOfStockCount = ReadDecimal(row, "OutOfStockCount") : snapshot.StoreCount = ReadDecimal(row, "StoreCount")
+        snapshot.Metrics.Add(CreateMetric("ItemCount", "عدد الأصناف المخزنية", snapshot.ItemCount, VelratoWorkspaceMetricKind.Count, "COUNT(TblItem) for stock item types", "Item", False, VelratoWorkspaceMetricAvailability.Available))
+        snapshot.Metrics.Add(CreateMetric("StockedItemCount", "أصناف ذات رصيد", snapshot.StockedItemCount, VelratoWorkspaceMetricKind.Count, "COUNT(items) WHERE SUM(TblStoreItem.StoreMelsavel)>0", "Item", False, VelratoWorkspaceMetricAvailability.Available))
+        snapshot.Metrics.Add(CreateMetric("InventoryValue", "قيمة المخزون", snapshot.InventoryValue, VelratoWorkspaceMetricKind.Amount, "SUM(TblStoreItem.StoreMelsavel * TblItem.ItemCost)", "ItemStoreBalance", True, snapshot.InventoryValueAvailability))
+        snapshot.Metrics.Add(CreateMetric("LowStockCount", "تحت حد الطلب", snapshot.LowStockCount, VelratoWorkspaceMetricKind.Count, "COUNT(items) WHERE StoreBalance>0 AND ReorderLevel>0 AND StoreBalance<=ReorderLevel", "Item", False, VelratoWorkspaceMetricAvailability.Available))
+        snapshot.Metrics.Add(CreateMetric("OutOfStockCount", "صفرية أو سالبة", snapshot.OutOfStockCount, VelratoWorkspaceMetricKind.Count, "COUNT(items) WHERE StoreBalance<=0", "Item", False, VelratoWorkspaceMetricAvailability.Available))
+        snapshot.Metrics.Add(CreateMetric("StoreCount", "المخازن الفعلية", snapshot.StoreCount, VelratoWorkspaceMetricKind.Count, "COUNT(TblStore) within user store scope", "Store", False, VelratoWorkspaceMetricAvailability.Available))
         snapshot.Trend = trendResult.Rows : snapshot.TrendBinding = BuildTrendBinding(context.AnalysisDimension) : snapshot.TrendTitle = GetTrendTitle(context.AnalysisDimension) : snapshot.LowStockItems = lowStockResult.Rows : snapshot.LowStockColumns = BuildLowStockColumns()
         Return snapshot
     End Function

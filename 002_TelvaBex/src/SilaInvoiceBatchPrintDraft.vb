@@ -10,7 +10,7 @@ Public Class SilaInvoiceBatchPrintDraft
     ''' Nothing.
     ''' </summary>
     Public Property SelectedDocumentTypeIds As New List(Of Integer)
-    Public Property BookOptions As New List(Of SilaSuggestionOption)
+    Public Property BookOptions As New List(Of VelratoSuggestionOption)
     Public Property Plan As New SilaQueryPlan
     Public Property MatchedCount As Integer = 0
 End Class

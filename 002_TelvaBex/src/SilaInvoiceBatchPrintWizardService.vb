@@ -333,7 +333,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
                               Nothing, logContext)
         End If
 
-        Dim accountRef As New SilaEntityRef(PendingAccount) With {.Text = draft.AccountText}
+        Dim accountRef As New VelratoEntityRef(PendingAccount) With {.Text = draft.AccountText}
         Dim resolution = SilaTreeResolver.Resolve(accountRef, PendingAccount, logContext)
         If resolution IsNot Nothing AndAlso resolution.IsResolved Then
             draft.AccountId = resolution.ResolvedEntity.Id.GetValueOrDefault()
@@ -385,7 +385,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
         Dim session = SaveDraftSession(chatId, draft, PendingBooks, draft.BookOptions)
         Dim rows As New List(Of InlineKeyboardButton())
 
-        For Each option1 In If(draft.BookOptions, New List(Of SilaSuggestionOption)())
+        For Each option1 In If(draft.BookOptions, New List(Of VelratoSuggestionOption)())
             If option1 Is Nothing OrElse option1.EntityId <= 0 Then Continue For
             Dim selected = draft.SelectedDocumentTypeIds IsNot Nothing AndAlso draft.SelectedDocumentTypeIds.Contains(option1.EntityId)
             Dim label = If(selected, "[x] ", "[ ] ") & option1.Label
@@ -496,7 +496,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
                                        draft As SilaInvoiceBatchPrintDraft,
                                        pendingType As String,
                                        message As String,
-                                       options As IEnumerable(Of SilaSuggestionOption),
+                                       options As IEnumerable(Of VelratoSuggestionOption),
                                        logContext As SilaAiLogContext) As SilaProcessResult
         Dim session = SaveDraftSession(chatId, draft, pendingType, options)
         Return SilaProcessResult.CreateNeedUserPick(message, Nothing, session)
@@ -505,8 +505,8 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
     Private Shared Function SaveDraftSession(chatId As Long,
                                              draft As SilaInvoiceBatchPrintDraft,
                                              pendingType As String,
-                                             options As IEnumerable(Of SilaSuggestionOption)) As SilaPendingPlanSession
-        Dim optionList As New List(Of SilaSuggestionOption)()
+                                             options As IEnumerable(Of VelratoSuggestionOption)) As SilaPendingPlanSession
+        Dim optionList As New List(Of VelratoSuggestionOption)()
         If options IsNot Nothing Then optionList.AddRange(options)
 
         Dim session As New SilaPendingPlanSession() With {
@@ -540,7 +540,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
 
     Private Shared Function BuildCustomPicker(sessionId As String,
                                                pendingType As String,
-                                               options As IEnumerable(Of SilaSuggestionOption),
+                                               options As IEnumerable(Of VelratoSuggestionOption),
                                                logContext As SilaAiLogContext) As InlineKeyboardMarkup
         Dim buttons As New List(Of InlineKeyboardButton())
         If options IsNot Nothing Then
@@ -565,7 +565,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
         If draft Is Nothing OrElse draft.Plan Is Nothing OrElse draft.AccountId <= 0 Then Return
         If draft.Plan.Entities Is Nothing Then draft.Plan.Entities = New SilaPlanEntities()
         draft.Plan.Entities.EnsureDefaults()
-        draft.Plan.Entities.Account = New SilaEntityRef(PendingAccount) With {
+        draft.Plan.Entities.Account = New VelratoEntityRef(PendingAccount) With {
             .Id = draft.AccountId,
             .Name = If(draft.AccountName, ""),
             .Text = If(If(draft.AccountName, ""), If(draft.AccountText, "")),
@@ -596,7 +596,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
         If draft Is Nothing Then Return
         If draft.SelectedDocumentTypeIds Is Nothing Then draft.SelectedDocumentTypeIds = New List(Of Integer)()
         draft.SelectedDocumentTypeIds.Clear()
-        For Each option1 In If(draft.BookOptions, New List(Of SilaSuggestionOption)())
+        For Each option1 In If(draft.BookOptions, New List(Of VelratoSuggestionOption)())
             If option1 IsNot Nothing AndAlso option1.EntityId > 0 Then draft.SelectedDocumentTypeIds.Add(option1.EntityId)
         Next
     End Sub
@@ -685,7 +685,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
 
     Private Shared Function ApplyDateRange(plan As SilaQueryPlan, text As String, logContext As SilaAiLogContext) As Boolean
         If plan Is Nothing Then Return False
-        If plan.DateRange Is Nothing Then plan.DateRange = New SilaPlanDateRange()
+        If plan.DateRange Is Nothing Then plan.DateRange = New VelratoPlanDateRange()
 
         Dim normalized = SilaCanonicalTerms.NormalizeDigitsToWestern(If(text, ""))
         Dim monthPattern = "(?:شهر|للشهر|الشهر)\s*(\d{1,2})(?:\s*(?:سنة|عام|لعام|لسنة)?\s*((?:19|20)\d{2}))?"
@@ -762,7 +762,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
         If plan Is Nothing Then Return
         Dim target = DateTime.Today.AddMonths(monthOffset)
         Dim start = New DateTime(target.Year, target.Month, 1)
-        If plan.DateRange Is Nothing Then plan.DateRange = New SilaPlanDateRange()
+        If plan.DateRange Is Nothing Then plan.DateRange = New VelratoPlanDateRange()
         ClearPeriodFilters(plan)
         plan.DateRange.Kind = "custom"
         plan.DateRange.From = start.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
@@ -850,7 +850,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
 
     Private Shared Sub SetOrAddFilter(plan As SilaQueryPlan, fieldName As String, op As String, value As String)
         If plan Is Nothing Then Return
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
         For Each filter In plan.Filters
             If filter IsNot Nothing AndAlso String.Equals(If(filter.Field, ""), fieldName, StringComparison.OrdinalIgnoreCase) Then
                 filter.Operator = If(op, "=")
@@ -858,7 +858,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
                 Return
             End If
         Next
-        plan.Filters.Add(New SilaPlanFilter() With {.Field = fieldName, .Operator = If(op, "="), .Value = If(value, "")})
+        plan.Filters.Add(New VelratoPlanFilter() With {.Field = fieldName, .Operator = If(op, "="), .Value = If(value, "")})
     End Sub
 
     Private Shared Sub RemoveFilter(plan As SilaQueryPlan, fieldName As String)
@@ -922,7 +922,7 @@ Public NotInheritable Class SilaInvoiceBatchPrintWizardService
         Return sb.ToString()
     End Function
 
-    Private Shared Function FindOption(options As IEnumerable(Of SilaSuggestionOption), entityId As Integer) As SilaSuggestionOption
+    Private Shared Function FindOption(options As IEnumerable(Of VelratoSuggestionOption), entityId As Integer) As VelratoSuggestionOption
         If options Is Nothing Then Return Nothing
         For Each option1 In options
             If option1 IsNot Nothing AndAlso option1.EntityId = entityId Then Return option1

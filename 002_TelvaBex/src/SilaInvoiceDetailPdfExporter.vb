@@ -21,7 +21,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         End If
 
         Dim capturedScope As SilaCapturedReportReadScope
-        Dim numberFormats As SilaNumberFormat.Snapshot
+        Dim numberFormats As VelratoNumberFormat.Snapshot
         Try
             ' The connection and number formats are captured on the calling thread before the
             ' worker starts. If capture fails, nothing is exported and Nothing is returned.
@@ -65,7 +65,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         Return exportResult
     End Function
 
-    Private Shared Function ExportCore(detailRows As DataTable, plan As SilaQueryPlan, logContext As SilaAiLogContext, numberFormats As SilaNumberFormat.Snapshot) As SilaPdfExportResult
+    Private Shared Function ExportCore(detailRows As DataTable, plan As SilaQueryPlan, logContext As SilaAiLogContext, numberFormats As VelratoNumberFormat.Snapshot) As SilaPdfExportResult
         ' Creating the folder does nothing if it already exists, so every attempt can write
         ' its file there.
         Directory.CreateDirectory(SilaPdfResultExporter.PdfFolderPath)
@@ -155,7 +155,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         }
     End Function
 
-    Private Shared Function TryExportWithSystemPrint(firstRow As DataRow, fullPath As String, fileName As String, title As String, numberFormats As SilaNumberFormat.Snapshot, ByRef blocked As Boolean) As SilaPdfExportResult
+    Private Shared Function TryExportWithSystemPrint(firstRow As DataRow, fullPath As String, fileName As String, title As String, numberFormats As VelratoNumberFormat.Snapshot, ByRef blocked As Boolean) As SilaPdfExportResult
         ' blocked starts True, so every early exit below leaves it True and ExportCore then
         ' stops without trying the stored layout, the report class or the built-in layout.
         ' Only a failed or empty render with a nonzero ShowSarPay value clears it and lets
@@ -248,7 +248,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         End Using
     End Function
 
-    Private Shared Function TryExportFromStoredLayout(detailRows As DataTable, logContext As SilaAiLogContext, firstRow As DataRow, fullPath As String, fileName As String, title As String, selection As SilaInvoiceReportLayoutLoader.InvoicePrintSelection, numberFormats As SilaNumberFormat.Snapshot) As SilaPdfExportResult
+    Private Shared Function TryExportFromStoredLayout(detailRows As DataTable, logContext As SilaAiLogContext, firstRow As DataRow, fullPath As String, fileName As String, title As String, selection As SilaInvoiceReportLayoutLoader.InvoicePrintSelection, numberFormats As VelratoNumberFormat.Snapshot) As SilaPdfExportResult
         Dim documentTypeId = ReadInteger(firstRow, "DocumentTypeId")
         Dim loadedLayout As SilaInvoiceReportLayoutLoader.LoadedInvoiceReportLayout = Nothing
 
@@ -275,7 +275,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         End Try
     End Function
 
-    Private Shared Function TryExportFromReportClass(detailRows As DataTable, logContext As SilaAiLogContext, firstRow As DataRow, fullPath As String, fileName As String, title As String, selection As SilaInvoiceReportLayoutLoader.InvoicePrintSelection, numberFormats As SilaNumberFormat.Snapshot) As SilaPdfExportResult
+    Private Shared Function TryExportFromReportClass(detailRows As DataTable, logContext As SilaAiLogContext, firstRow As DataRow, fullPath As String, fileName As String, title As String, selection As SilaInvoiceReportLayoutLoader.InvoicePrintSelection, numberFormats As VelratoNumberFormat.Snapshot) As SilaPdfExportResult
         Dim documentTypeId = ReadInteger(firstRow, "DocumentTypeId")
 
         Try
@@ -292,7 +292,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         End Try
     End Function
 
-    Private Shared Sub ExportDevExpressInvoiceReport(report As XtraReport, detailRows As DataTable, logContext As SilaAiLogContext, firstRow As DataRow, fullPath As String, layoutSource As String, reportName As String, paperType As Integer, numberFormats As SilaNumberFormat.Snapshot)
+    Private Shared Sub ExportDevExpressInvoiceReport(report As XtraReport, detailRows As DataTable, logContext As SilaAiLogContext, firstRow As DataRow, fullPath As String, layoutSource As String, reportName As String, paperType As Integer, numberFormats As VelratoNumberFormat.Snapshot)
         ' Deduplication comes before binding, so the layout, the parameters and FatoraPCs all
         ' see each line once.
         Dim uniqueRows = BuildDistinctInvoiceRows(detailRows, logContext)
@@ -322,7 +322,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         report.ExportToPdf(fullPath)
     End Sub
 
-    Private Shared Sub ApplyReportParameters(report As XtraReport, invoiceRow As DataRow, detailRows As DataTable, companyInfo As DataRow, userInfo As DataRow, logContext As SilaAiLogContext, numberFormats As SilaNumberFormat.Snapshot)
+    Private Shared Sub ApplyReportParameters(report As XtraReport, invoiceRow As DataRow, detailRows As DataTable, companyInfo As DataRow, userInfo As DataRow, logContext As SilaAiLogContext, numberFormats As VelratoNumberFormat.Snapshot)
         Dim appliedParameters As New List(Of String)()
         ' The title comes from TblInfo Titel, then ClientName, then the invoice's CompanyName,
         ' and the first non-blank value wins.
@@ -479,7 +479,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         detail.Controls.Add(table)
     End Sub
 
-    Private Shared Sub AddFooter(footer As ReportFooterBand, row As DataRow, detailRows As DataTable, numberFormats As SilaNumberFormat.Snapshot)
+    Private Shared Sub AddFooter(footer As ReportFooterBand, row As DataRow, detailRows As DataTable, numberFormats As VelratoNumberFormat.Snapshot)
         Dim total = ReadDecimal(row, "HeaderTotal")
         Dim discount = ReadDecimal(row, "HeaderDiscount")
         Dim net = ReadDecimal(row, "HeaderNet")
@@ -520,7 +520,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         footer.Controls.Add(pageInfo)
     End Sub
 
-    Private Shared Function BuildLineTable(source As DataTable, numberFormats As SilaNumberFormat.Snapshot) As DataTable
+    Private Shared Function BuildLineTable(source As DataTable, numberFormats As VelratoNumberFormat.Snapshot) As DataTable
         Dim table As New DataTable("InvoiceLines")
         table.Columns.Add("LineNumber", GetType(String))
         table.Columns.Add("ItemId", GetType(String))
@@ -854,7 +854,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         Next
     End Sub
 
-    Private Shared Function NumberText(formats As SilaNumberFormat.Snapshot, kind As SilaNumberKind, value As Decimal) As String
+    Private Shared Function NumberText(formats As VelratoNumberFormat.Snapshot, kind As SilaNumberKind, value As Decimal) As String
         Dim result As String = Nothing
         ' When the snapshot has no format for the kind, N3 with the invariant culture is used.
         ' For example, 1234.5 gives "1,234.500".
@@ -864,7 +864,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         Return FormatAmount(value)
     End Function
 
-    Private Shared Function NumberAmountWords(formats As SilaNumberFormat.Snapshot, amount As Decimal, currency As String) As String
+    Private Shared Function NumberAmountWords(formats As VelratoNumberFormat.Snapshot, amount As Decimal, currency As String) As String
         Return SilaNumberDisplayHooks.AmountWords(formats, amount, currency, "جزء", Function(value, name, part) BuildArabicAmountWords(value, name))
     End Function
 

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 
 Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
 
-    Private Shared Sub SaveOrdinaryWithin(connection As SqlConnection, transaction As SqlTransaction, request As SilaInvoicePostingRequest, header As DataRow, batch As Boolean, result As SilaInvoicePostingResult, beforeCommit As Action)
+    Private Shared Sub SaveOrdinaryWithin(connection As SqlConnection, transaction As SqlTransaction, request As SilaInvoicePostingRequest, header As DataRow, batch As Boolean, result As VelratoInvoicePostingResult, beforeCommit As Action)
         ' Old journal accounts, item/store pairs, store and cost center are read before any
         ' update. The refresh at the end must also cover accounts and stock the document no longer
         ' touches.
@@ -237,12 +237,12 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         If beforeCommit IsNot Nothing Then beforeCommit.Invoke()
     End Sub
 
-    Friend Shared Function SaveWithin(connection As SqlConnection, transaction As SqlTransaction, request As SilaInvoicePostingRequest) As SilaInvoicePostingResult
+    Friend Shared Function SaveWithin(connection As SqlConnection, transaction As SqlTransaction, request As SilaInvoicePostingRequest) As VelratoInvoicePostingResult
         If connection Is Nothing OrElse transaction Is Nothing Then Throw New InvalidOperationException("يلزم اتصال ومعاملة المستند المفتوحة نفسها.")
         ' Only purchase (2) and purchase return (4) are accepted here, without correction sheets
         ' or manufacturing outputs, and always saved with batch off.
         If request Is Nothing OrElse request.FatoraID <= 0 OrElse request.SheetID <= 0 OrElse (request.FormType <> 2 AndAlso request.FormType <> 4) OrElse request.EffectiveCorrectionSheetID > 0 OrElse request.ManufacturingOutputs IsNot Nothing Then Throw New ArgumentException("بيانات المستند غير صحيحة.")
-        Dim result = New SilaInvoicePostingResult()
+        Dim result = New VelratoInvoicePostingResult()
         Try
             ' The session context is set for the whole save and reset in the Finally block. A
             ' failed reset is swallowed so it cannot hide an exception thrown by the save itself.

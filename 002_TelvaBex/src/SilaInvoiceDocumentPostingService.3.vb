@@ -112,14 +112,14 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         Dim expenses = SilaInvoiceExpenseService.GetManufacturingExpenseTotals(con, tx, invoice, sheet, workOrderLoading)
         ' For example, net 450 at rate 2 is 900 base; with 100 base expenses that is 1000 base,
         ' 500 in currency, and unit price 200 at quantity 2.5.
-        Dim result As New SilaInvoicePostingResult With {.OutputBaseTotal = Money(netCurrency * rate + expenses.Total), .ExpenseBaseTotal = expenses.Total}
+        Dim result As New VelratoInvoicePostingResult With {.OutputBaseTotal = Money(netCurrency * rate + expenses.Total), .ExpenseBaseTotal = expenses.Total}
         result.OutputCurrencyTotal = Money(result.OutputBaseTotal / rate)
         result.OutputUnitPrice = Math.Round(result.OutputCurrencyTotal / quantity, 6, MidpointRounding.AwayFromZero)
         Dim request As New SilaInvoicePostingRequest With {.FatoraID = invoice, .SheetID = sheet, .FormType = 14, .OutputItemID = product, .OutputUnitID = unit, .OutputUnitFactor = factor, .OutputQuantity = quantity, .OutputStoreID = Convert.ToInt64(Number(output.Rows(0), "StoreID")), .OutputName = Text(output.Rows(0), "ItemName"), .WorkOrderLoading = workOrderLoading}
         SaveOutput(con, tx, request, Convert.ToInt64(Number(header, "CurrID")), rate, Convert.ToInt64(Number(header, "TreeCostID")), result)
     End Sub
 
-    Private Shared Function SaveOutput(con As SqlConnection, tx As SqlTransaction, request As SilaInvoicePostingRequest, currency As Long, rate As Decimal, center As Long, result As SilaInvoicePostingResult) As Long
+    Private Shared Function SaveOutput(con As SqlConnection, tx As SqlTransaction, request As SilaInvoicePostingRequest, currency As Long, rate As Decimal, center As Long, result As VelratoInvoicePostingResult) As Long
         Dim output = Query(con, tx, "SELECT IDNumber FROM dbo.TblFatoraHaraka WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@invoice AND DocumentType=@sheet AND IsEntajRow=1", "@invoice", request.FatoraID, "@sheet", request.SheetID)
         If output.Rows.Count > 1 Then Throw New InvalidOperationException("توجد حركات متعددة للمنتج النهائي.")
         ' Uses the same rounding as outputBase, so Kmia matches the value ReloadRecipe wrote.

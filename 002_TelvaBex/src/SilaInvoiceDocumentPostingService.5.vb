@@ -57,7 +57,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
             AddJournal(con, tx, qaid, request, row.TreeID, center, currency, rate, row.CurrAmount, debit, note, row.BaseAmount)
         Next
     End Sub
-    Friend Shared Function StockAccountSharesByWeight(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, headerStore As Long, useLineSum As Boolean, totalBase As Decimal, rate As Decimal) As List(Of SilaStockAccountShare)
+    Friend Shared Function StockAccountSharesByWeight(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, headerStore As Long, useLineSum As Boolean, totalBase As Decimal, rate As Decimal) As List(Of VelratoStockAccountShare)
         ' A rate of zero or less is treated as 1, so the currency amount equals the base.
         If rate <= 0D Then rate = 1D
         ' The line store falls back to the header store, and so does the account. A store with no
@@ -91,16 +91,16 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                     End If
                 Next
             End If
-            Return New List(Of SilaStockAccountShare) From {New SilaStockAccountShare With {.TreeID = treeID, .StoreID = storeID, .BaseAmount = Money(totalBase), .CurrAmount = Money(totalBase / rate)}}
+            Return New List(Of VelratoStockAccountShare) From {New VelratoStockAccountShare With {.TreeID = treeID, .StoreID = storeID, .BaseAmount = Money(totalBase), .CurrAmount = Money(totalBase / rate)}}
         End If
-        Dim shares As New List(Of SilaStockAccountShare)
-        Dim largest As SilaStockAccountShare = Nothing
+        Dim shares As New List(Of VelratoStockAccountShare)
+        Dim largest As VelratoStockAccountShare = Nothing
         Dim largestTree As Long
         Dim largestWeight = Decimal.MinValue
         For Each pair In weights
             ' Each share is rounded on its own. For example, 100 split over three equal weights
             ' gives 33.333 each, and the 0.001 left over goes to the largest weight.
-            Dim share As New SilaStockAccountShare With {.TreeID = pair.Key, .BaseAmount = Money(totalBase * pair.Value / totalWeight)}
+            Dim share As New VelratoStockAccountShare With {.TreeID = pair.Key, .BaseAmount = Money(totalBase * pair.Value / totalWeight)}
             If stores(pair.Key).Count = 1 Then
                 For Each storeKey In stores(pair.Key) : share.StoreID = storeKey : Next
             End If
@@ -124,7 +124,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         If largest IsNot Nothing Then largest.CurrAmount += currRemainder
         Return shares
     End Function
-    Friend Shared Function StockAccountSharesByWeight(connectionString As String, invoice As Long, sheet As Long, headerStore As Long, useLineSum As Boolean, totalBase As Decimal, rate As Decimal) As List(Of SilaStockAccountShare)
+    Friend Shared Function StockAccountSharesByWeight(connectionString As String, invoice As Long, sheet As Long, headerStore As Long, useLineSum As Boolean, totalBase As Decimal, rate As Decimal) As List(Of VelratoStockAccountShare)
         Using con As New SqlConnection(connectionString)
             con.Open()
             Return StockAccountSharesByWeight(con, Nothing, invoice, sheet, headerStore, useLineSum, totalBase, rate)
@@ -135,7 +135,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         Dim value = Scalar(con, tx, "SELECT StoreTreeID FROM dbo.TblStore WHERE StoreID=@id", "@id", headerStore)
         Return If(value Is Nothing OrElse value Is DBNull.Value, 0L, Convert.ToInt64(value))
     End Function
-    Friend Shared Function StockJournalShares(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, formType As Integer, rate As Decimal, total As Decimal) As List(Of SilaStockAccountShare)
+    Friend Shared Function StockJournalShares(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, formType As Integer, rate As Decimal, total As Decimal) As List(Of VelratoStockAccountShare)
         If rate <= 0D Then rate = 1D
         total = Money(total)
         Dim rows = Query(con, tx, "SELECT h.*,0 AS ItemType FROM dbo.TblFatoraHaraka h WHERE h.FatoraID=@invoice AND h.DocumentType=@sheet AND ISNULL(h.IsEntajRow,0)<>1 ORDER BY h.IDNumber", "@invoice", invoice, "@sheet", sheet)
@@ -168,12 +168,12 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
             accountAmounts(account) += pair.Value
             accountStores(account).Add(pair.Key)
         Next
-        Dim shares As New List(Of SilaStockAccountShare)
-        Dim largest As SilaStockAccountShare = Nothing
+        Dim shares As New List(Of VelratoStockAccountShare)
+        Dim largest As VelratoStockAccountShare = Nothing
         Dim largestAmount = Decimal.MinValue
         For Each pair In accountAmounts
             If pair.Value = 0D Then Continue For
-            Dim share As New SilaStockAccountShare With {.TreeID = pair.Key, .BaseAmount = pair.Value}
+            Dim share As New VelratoStockAccountShare With {.TreeID = pair.Key, .BaseAmount = pair.Value}
             If accountStores(pair.Key).Count = 1 Then
                 For Each storeKey In accountStores(pair.Key) : share.StoreID = storeKey : Next
             End If
@@ -251,7 +251,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         ' the save.
         Execute(con, tx, "UPDATE dbo.[" & table.Replace("]", "]]") & "] SET " & String.Join(",", assignments) & " WHERE [" & key.Replace("]", "]]") & "]=@id AND [" & ownerKey.Replace("]", "]]") & "]=@owner; IF @@ROWCOUNT<>1 THROW 51000,N'تغير المستند أثناء الحفظ.',1;", args.ToArray())
     End Sub
-    Friend Shared Sub AuthorizeEffectiveWithdrawalPreviewWithin(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, preview As SilaInventoryValuationPreview)
+    Friend Shared Sub AuthorizeEffectiveWithdrawalPreviewWithin(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, preview As VelratoInventoryValuationPreview)
         ' A preview requires a captured authority with a positive actor.
         Dim authority = SilaQaidDocumentCommandService.CurrentAuthority.TryCapture()
         If authority Is Nothing OrElse authority.Actor <= 0 Then Throw New UnauthorizedAccessException("تعذر التقاط سياق عرض سحب الأثر.")

@@ -2,7 +2,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 
 Partial Public Module SilaInvoiceDocumentPostingService
-    Friend Function ChangeEffectiveLifecycleNativeWithin(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, actor As Long, restore As Boolean, stamp As Date, expectedSnapshot As String, previewToken As String, beforeCommit As Action) As SilaInvoicePostingResult
+    Friend Function ChangeEffectiveLifecycleNativeWithin(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, actor As Long, restore As Boolean, stamp As Date, expectedSnapshot As String, previewToken As String, beforeCommit As Action) As VelratoInvoicePostingResult
         Dim authority = SilaQaidDocumentCommandService.CurrentAuthority.TryCapture()
         ' The captured authority must belong to the same positive actor that is stamped on the
         ' row.
@@ -18,14 +18,14 @@ Partial Public Module SilaInvoiceDocumentPostingService
         ' caller previewed. DocumentWait must be 1 for the checks that follow.
         Dim request = New SilaInvoicePostingRequest() With {.FatoraID = invoice, .SheetID = sheet, .FormType = 14, .DocumentWait = 1, .ExpectedDocumentWait = 1, .ExpectedDocumentSnapshot = expectedSnapshot, .EffectiveCorrectionSheetID = CLng(effectivePostings.Rows(0)(0)), .ManufacturingOutputs = batch.Outputs, .AllocationMode = batch.AllocationMode, .WorkOrderLoading = batch.WorkOrderLoading, .ManufacturingDiscountPercent = batch.DiscountPercent, .BaseCurrencyID = CLng(OBJ.ToDec(SysCurrID, Nothing)), .RevaluationPreviewToken = If(restore, SilaInventoryValuationReplayService.CaptureSourceSnapshot(con, tx, invoice, sheet), previewToken)}
         Dim label = If(restore, "Edit", "Delete")
-        Dim result As SilaInvoicePostingResult
+        Dim result As VelratoInvoicePostingResult
         Using SilaManufacturingBatchService.EnterBatchWriter(con, tx)
             ' The delete flag passed to authorization is true exactly when this is not a restore.
             result = ChangeEffectiveLifecycleWithin(con, tx, request, actor, restore, stamp, Function(innerCon, innerTx, source, target, expensesFromDatabase, extrasFromDatabase, calledOperation) SilaInvoiceDocumentPostingAuthorization.AuthorizeWithinTransaction(innerCon, innerTx, request.HeaderValues, source, target, authority, "SAVE_INVOICE", calledOperation, label.StartsWith("Delete", StringComparison.OrdinalIgnoreCase), request.ReviewRecipientUserNo, actor), beforeCommit)
         End Using
         Return result
     End Function
-    Friend Function ChangeEffectiveLifecycleWithin(con As SqlConnection, tx As SqlTransaction, supplied As SilaInvoicePostingRequest, actor As Long, restore As Boolean, stamp As Date, authorize As Func(Of SqlConnection, SqlTransaction, DataRow, DataRow, DataTable, DataTable, String, Boolean), Optional beforeCommit As Action = Nothing) As SilaInvoicePostingResult
+    Friend Function ChangeEffectiveLifecycleWithin(con As SqlConnection, tx As SqlTransaction, supplied As SilaInvoicePostingRequest, actor As Long, restore As Boolean, stamp As Date, authorize As Func(Of SqlConnection, SqlTransaction, DataRow, DataRow, DataTable, DataTable, String, Boolean), Optional beforeCommit As Action = Nothing) As VelratoInvoicePostingResult
         ' Every HOLDLOCK read relies on a serializable transaction on this same connection to keep
         ' the locked rows stable until commit.
         If con Is Nothing OrElse tx Is Nothing OrElse tx.Connection IsNot con OrElse tx.IsolationLevel <> IsolationLevel.Serializable OrElse actor <= 0 OrElse authorize Is Nothing Then Throw New InvalidOperationException("يلزم مالك معاملة التصنيع والمستخدم الأصليان.")
@@ -66,7 +66,7 @@ Partial Public Module SilaInvoiceDocumentPostingService
         If restore AndAlso unresolved Then Throw New InvalidOperationException("لا تستعد المصدر قبل اكتمال عكس أثره المالي المحفوظ.")
         ' Only a delete with pending effects writes a reversal. Otherwise the result is built
         ' without touching effects, and its revision is a hash of the actor and request.
-        Dim result = If(unresolved, SaveEffectiveWithin(con, tx, senderRow, request, actor, authorize, Nothing), New SilaInvoicePostingResult() With {.EffectiveCorrection = True, .EffectiveDesiredApproved = False, .BecameDraft = True, .QaidID = CLng(Number(senderRow, "QaidID")), .EffectiveRevision = EffectiveOperationRevision(request, actor), .EffectiveNativeResults = New DataTable()})
+        Dim result = If(unresolved, SaveEffectiveWithin(con, tx, senderRow, request, actor, authorize, Nothing), New VelratoInvoicePostingResult() With {.EffectiveCorrection = True, .EffectiveDesiredApproved = False, .BecameDraft = True, .QaidID = CLng(Number(senderRow, "QaidID")), .EffectiveRevision = EffectiveOperationRevision(request, actor), .EffectiveNativeResults = New DataTable()})
         ' These snapshots are taken after the reversal but before the state update. The update
         ' must leave all four unchanged.
         Dim effectSnapshot = SilaInventoryValuationReplayService.CaptureSourceSnapshot(con, tx, request.FatoraID, request.SheetID)
@@ -196,7 +196,7 @@ Partial Public Module SilaInvoiceDocumentPostingService
         copied.ManufacturingOutputs = source.ManufacturingOutputs.Select(Function(row) row.Copy()).ToList()
         ' Byte arrays are cloned, and other header values are copied by reference.
         For Each item In source.HeaderValues : copied.HeaderValues(item.Key) = If(TypeOf item.Value Is Byte(), CType(item.Value, Byte()).Clone(), item.Value) : Next
-        If source.Expenses IsNot Nothing Then copied.Expenses = source.Expenses.Select(Function(row) New SilaInvoiceExpenseLine() With {.ExpenseID = row.ExpenseID, .FatoraID = row.FatoraID, .DocumentType = row.DocumentType, .TreeID = row.TreeID, .CurrID = row.CurrID, .CurrSarf = row.CurrSarf, .CurrCredit = row.CurrCredit, .SortOrder = row.SortOrder, .TemplateExpenseID = row.TemplateExpenseID, .SourceProductID = row.SourceProductID, .Note = row.Note, .RowVersion = If(row.RowVersion Is Nothing, Nothing, CType(row.RowVersion.Clone(), Byte()))}).ToList()
+        If source.Expenses IsNot Nothing Then copied.Expenses = source.Expenses.Select(Function(row) New VelratoInvoiceExpenseLine() With {.ExpenseID = row.ExpenseID, .FatoraID = row.FatoraID, .DocumentType = row.DocumentType, .TreeID = row.TreeID, .CurrID = row.CurrID, .CurrSarf = row.CurrSarf, .CurrCredit = row.CurrCredit, .SortOrder = row.SortOrder, .TemplateExpenseID = row.TemplateExpenseID, .SourceProductID = row.SourceProductID, .Note = row.Note, .RowVersion = If(row.RowVersion Is Nothing, Nothing, CType(row.RowVersion.Clone(), Byte()))}).ToList()
         Return copied
     End Function
 

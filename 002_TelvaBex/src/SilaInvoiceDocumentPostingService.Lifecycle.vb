@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
     Private Shared Function SaveEffectiveWithin(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal header As DataRow, ByVal request As SilaInvoicePostingRequest, ByVal actor As Long _
                                               , ByVal authorize As Func(Of SqlConnection, SqlTransaction, DataRow, DataRow, DataTable, DataTable, String, Boolean) _
-                                              , ByVal beforeCommit As Action) As SilaInvoicePostingResult
+                                              , ByVal beforeCommit As Action) As VelratoInvoicePostingResult
         If actor <= 0 OrElse authorize Is Nothing Then Throw New UnauthorizedAccessException("سياق المستخدم الفعلي غير متاح للتصحيح.")
         Dim effectiveRevision As String = EffectiveOperationRevision(request, actor)
         ' HOLDLOCK keeps the sheet row locked until the transaction ends.
@@ -11,7 +11,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         If correctionSheet.Rows.Count <> 1 Then Throw New UnauthorizedAccessException("دفتر التصحيح المختار غير موجود.")
         ' A non-null result means this revision was already recorded, so nothing is written again.
         Dim savedEffectiveResults As DataTable = ReadEffectiveKnown(con, tx, request, actor, effectiveRevision)
-        Dim effectiveResult As New SilaInvoicePostingResult With {
+        Dim effectiveResult As New VelratoInvoicePostingResult With {
             .EffectiveCorrection = True,
             .EffectiveRevision = effectiveRevision,
             .EffectiveDesiredApproved = request.DocumentWait = 0,
@@ -64,9 +64,9 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         ' If the state table is absent, the count is 0 and the database is treated as not
         ' archived.
         If Convert.ToInt32(Scalar(con, tx, "IF OBJECT_ID(N'dbo.TblFiscalYearDatabaseState',N'U') IS NOT NULL SELECT COUNT(*) FROM dbo.TblFiscalYearDatabaseState WHERE StateID=1 AND StateCode=2 ELSE SELECT 0")) <> 0 Then Throw New InvalidOperationException("قاعدة السنة مؤرشفة؛ لم يُنشأ تصحيح.")
-        Dim preview As SilaInventoryValuationPreview = SilaInventoryValuationReplayService.PreviewEffectiveWithin(con, tx, request.FatoraID, request.SheetID, request.DocumentWait = 0, False, False)
+        Dim preview As VelratoInventoryValuationPreview = SilaInventoryValuationReplayService.PreviewEffectiveWithin(con, tx, request.FatoraID, request.SheetID, request.DocumentWait = 0, False, False)
         If preview.NeedsSourceReview Then
-            Dim reviewResult As SilaInvoicePostingResult = RecordSavedManufacturingReviewWithin(con, tx, header, request, preview, beforeCommit)
+            Dim reviewResult As VelratoInvoicePostingResult = RecordSavedManufacturingReviewWithin(con, tx, header, request, preview, beforeCommit)
             ' Final authority is checked after the review is recorded, while it is still inside
             ' the open transaction.
             If Not authorize(con, tx, header, correctionSheet.Rows(0), Nothing, Nothing, "Final") Then Throw New UnauthorizedAccessException("تغيرت صلاحية المصدر قبل تسجيل المراجعة.")

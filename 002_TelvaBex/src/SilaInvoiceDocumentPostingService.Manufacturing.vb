@@ -54,7 +54,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                                                          ByVal invoice As Long,
                                                          ByVal sheet As Long,
                                                          ByVal approved As Boolean) _
-            As SilaInventoryValuationPreview
+            As VelratoInventoryValuationPreview
         ' Authority is captured before any connection opens, and a non-positive Actor is
         ' treated as no user.
         Dim capturedAuthority = SilaQaidDocumentCommandService.CurrentAuthority.TryCapture()
@@ -240,7 +240,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                                                   ByVal previewToken As String,
                                                   Optional ByVal reviewRecipient As Long = 0,
                                                   Optional ByVal beforeCommit As Action = Nothing _
-                                                  ) As SilaInvoicePostingResult
+                                                  ) As VelratoInvoicePostingResult
         Dim capturedAuthority = SilaQaidDocumentCommandService.CurrentAuthority.TryCapture()
         If capturedAuthority Is Nothing OrElse capturedAuthority.Actor <= 0 Then _
             Throw New UnauthorizedAccessException("تعذر التقاط المستخدم والشركة الأصليين للتصنيع.")
@@ -308,7 +308,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
     ''' </summary>
     Public Shared Function ReadManufacturingCorrectionPublication(
         ByVal connectionString As String, ByVal invoice As Long, ByVal sheet As Long,
-        ByVal known As SilaInvoicePostingResult) As SilaInvoicePostingResult
+        ByVal known As VelratoInvoicePostingResult) As VelratoInvoicePostingResult
         If known Is Nothing OrElse Not known.EffectiveCorrection Then _
             Throw New ArgumentException("نتيجة التصحيح المعروفة مطلوبة لإكمال العرض.")
         ' Copy keeps the caller's table unchanged. A missing result set becomes an empty
@@ -410,7 +410,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                         effectiveNative.Merge(readPage, False, MissingSchemaAction.Error)
                     Next
                 End If
-                Dim publication = New SilaInvoicePostingResult() With {
+                Dim publication = New VelratoInvoicePostingResult() With {
                     .EffectiveCorrection = True,
                     .EffectiveDesiredApproved = known.EffectiveDesiredApproved,
                     .EffectiveKnownPreviously = True,

@@ -9,7 +9,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
     Public Shared Function ReadManufacturingCorrectionResult(
         ByVal connectionString As String,
         ByVal invoice As Long, ByVal sheet As Long, ByVal correctionSheet As Long,
-        ByVal revision As String, ByVal approved As Boolean) As SilaInvoicePostingResult
+        ByVal revision As String, ByVal approved As Boolean) As VelratoInvoicePostingResult
         ' The revision must be exactly 64 uppercase hex characters. Lowercase, spaces or a
         ' trailing newline fail, because \A and \z anchor the whole string.
         If revision Is Nothing OrElse Not Regex.IsMatch(revision, "\A[0-9A-F]{64}\z") Then
@@ -60,7 +60,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                         Throw New UnauthorizedAccessException("تغير نطاق عرض النتيجة المحفوظة.")
                     End If
                 Next
-                Dim result As New SilaInvoicePostingResult With {.EffectiveCorrection = True, .EffectiveDesiredApproved = approved, .EffectiveKnownPreviously = True, .EffectivePresentationAllowed = True, .EffectiveRevision = revision, .EffectiveNativeResults = effective}
+                Dim result As New VelratoInvoicePostingResult With {.EffectiveCorrection = True, .EffectiveDesiredApproved = approved, .EffectiveKnownPreviously = True, .EffectivePresentationAllowed = True, .EffectiveRevision = revision, .EffectiveNativeResults = effective}
                 result.DocumentSnapshot = CaptureSnapshot(connection, tx, invoice, sheet, 14, False)
                 result.BecameDraft = True
                 result.QaidID = Convert.ToInt64(Number(header, "QaidID"))
@@ -71,7 +71,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         End Using
     End Function
 
-    Public Shared Function Save(ByVal connectionString As String, ByVal request As SilaInvoicePostingRequest, Optional ByVal beforeCommit As Action = Nothing) As SilaInvoicePostingResult
+    Public Shared Function Save(ByVal connectionString As String, ByVal request As SilaInvoicePostingRequest, Optional ByVal beforeCommit As Action = Nothing) As VelratoInvoicePostingResult
         ' الحفظ العام اقترن بحقائق فوترة تتجاوز منشأة الحركة الأصلية. مصادر الحفظ
         ' القديمة لا تملك هويتي التّصحيح الظاهرة بدون توسيع فجوة provenance، لذلك يرفض
         ' هذا المسار ويُوجَّه إلى الحفظ الخاص للصف الذي يكتب طبقة الحركة.
@@ -88,7 +88,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         Return result
     End Function
 
-    Private Shared Function SaveCore(ByVal connectionString As String, ByVal request As SilaInvoicePostingRequest, ByVal beforeCommit As Action, Optional ByVal effectiveActor As Long = -1L, Optional ByVal effectiveAuthorize As Func(Of SqlConnection, SqlTransaction, DataRow, DataRow, DataTable, DataTable, String, Boolean) = Nothing, Optional ByVal afterEffectiveKnownCommit As Action = Nothing) As SilaInvoicePostingResult
+    Private Shared Function SaveCore(ByVal connectionString As String, ByVal request As SilaInvoicePostingRequest, ByVal beforeCommit As Action, Optional ByVal effectiveActor As Long = -1L, Optional ByVal effectiveAuthorize As Func(Of SqlConnection, SqlTransaction, DataRow, DataRow, DataTable, DataTable, String, Boolean) = Nothing, Optional ByVal afterEffectiveKnownCommit As Action = Nothing) As VelratoInvoicePostingResult
         ' Only form types 2, 4 and 14 are accepted.
         If request Is Nothing OrElse request.FatoraID <= 0 OrElse request.SheetID <= 0 OrElse (request.FormType <> 2 AndAlso request.FormType <> 4 AndAlso request.FormType <> 14) Then
             Throw New ArgumentException("بيانات المستند غير صحيحة.")
@@ -96,7 +96,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         If request.EffectiveCorrectionSheetID > 0L Then
             request = CopyEffectiveSaveRequest(request)
         End If
-        Dim result As New SilaInvoicePostingResult()
+        Dim result As New VelratoInvoicePostingResult()
         Dim effectiveCommitted = False, reviewCommitted = False, reviewCommitUnknown = False, effectiveCommitUnknown = False
         Dim operationRevision As String = Nothing
         Try

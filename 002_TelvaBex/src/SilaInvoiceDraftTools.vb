@@ -1282,7 +1282,7 @@ Friend NotInheritable Class SilaInvoiceDraftTools
             Throw New UnauthorizedAccessException(
                 "تعذر التحقق من صلاحية تغيير مخزن المستند.")
         ' SaveUser must not be null, because Convert.ToInt64 throws on DBNull.
-        Dim context As New SilaPermissionContext With {
+        Dim context As New VelratoPermissionContext With {
             .ResourceKey = descriptor.ResourceKey,
             .OwnerUserNo =
                 Convert.ToInt64(header("SaveUser")),
@@ -1329,7 +1329,7 @@ Friend NotInheritable Class SilaInvoiceDraftTools
         If legacy.Rows.Count <> 1 OrElse descriptor Is Nothing Then _
             Throw New UnauthorizedAccessException(
                 "تعذر التحقق من صلاحية تغيير مخزن المستند.")
-        Dim context As New SilaPermissionContext With {
+        Dim context As New VelratoPermissionContext With {
             .ResourceKey = descriptor.ResourceKey,
             .OwnerUserNo = Convert.ToInt64(header("SaveUser")),
             .SheetID = Sheet}
@@ -1395,7 +1395,7 @@ Friend NotInheritable Class SilaInvoiceDraftTools
         If group.Rows.Count <> 1 OrElse descriptor Is Nothing Then _
             Throw New UnauthorizedAccessException(
                 "تعذر التحقق من صلاحية تعديل المستند الحالية.")
-        Dim context As New SilaPermissionContext With {
+        Dim context As New VelratoPermissionContext With {
             .ResourceKey = descriptor.ResourceKey,
             .OwnerUserNo = Convert.ToInt64(header("SaveUser")),
             .SheetID = Sheet,
@@ -1418,7 +1418,7 @@ Friend NotInheritable Class SilaInvoiceDraftTools
         If legacy.Rows.Count <> 1 OrElse descriptor Is Nothing Then _
             Throw New UnauthorizedAccessException(
                 "تعذر التحقق من صلاحية تعديل المستند الحالية.")
-        Dim context As New SilaPermissionContext With {
+        Dim context As New VelratoPermissionContext With {
             .ResourceKey = descriptor.ResourceKey,
             .OwnerUserNo = Convert.ToInt64(header("SaveUser")),
             .SheetID = Sheet,

@@ -50,7 +50,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' Approval is tested before saving because "حفظ واعتماد" also contains "حفظ". Text containing
     ''' neither word leaves RequestedAction unchanged.
     ''' </summary>
-    Private Shared Sub ApplyRequestedAction(ByVal draft As SilaInvoiceEntryDraft, ByVal value As String)
+    Private Shared Sub ApplyRequestedAction(ByVal draft As VelratoInvoiceEntryDraft, ByVal value As String)
         If draft Is Nothing Then
             Return
         End If
@@ -63,14 +63,14 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         End If
     End Sub
 
-    Private Shared Sub ApplyItemsText(ByVal draft As SilaInvoiceEntryDraft,
+    Private Shared Sub ApplyItemsText(ByVal draft As VelratoInvoiceEntryDraft,
                                       ByVal text As String,
                                       ByVal logContext As SilaAiLogContext)
         If draft Is Nothing Then
             Return
         End If
         If draft.Items Is Nothing Then
-            draft.Items = New List(Of SilaInvoiceEntryLineDraft)()
+            draft.Items = New List(Of VelratoInvoiceEntryLineDraft)()
         End If
 
         ' CRLF is replaced before lone CR so a Windows line break becomes one LF. The split below
@@ -82,7 +82,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Dim lines() As String = Regex.Split(source, "\n+")
         ' Starts from the last existing item, so quantity, price or note lines at the top of this
         ' text attach to an item added by an earlier call.
-        Dim currentLine As SilaInvoiceEntryLineDraft = If(draft.Items.Count > 0, draft.Items(draft.Items.Count - 1), Nothing)
+        Dim currentLine As VelratoInvoiceEntryLineDraft = If(draft.Items.Count > 0, draft.Items(draft.Items.Count - 1), Nothing)
 
         For Each rawLine As String In lines
             Dim line As String = (If(rawLine, "")).Trim()
@@ -97,7 +97,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                     If lineValue = "" Then
                         Continue For
                     End If
-                    Dim parsedItem As SilaInvoiceEntryLineDraft = ParseItemSegment(lineValue, logContext)
+                    Dim parsedItem As VelratoInvoiceEntryLineDraft = ParseItemSegment(lineValue, logContext)
                     ' currentLine moves to the new line even when its item text is empty and it is
                     ' not added. Following quantity, price or note lines then go to that dropped
                     ' line rather than to the previous item.
@@ -148,14 +148,14 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' Precedence: structured items, then AI extraction for documents, images or table-like text,
     ''' then line parsing. An AI result that is null or empty falls back to ApplyItemsText.
     ''' </summary>
-    Private Shared Sub ApplyExtractedItems(ByVal draft As SilaInvoiceEntryDraft,
-                                           ByVal extracted As SilaInvoiceItemInputExtractionResult,
+    Private Shared Sub ApplyExtractedItems(ByVal draft As VelratoInvoiceEntryDraft,
+                                           ByVal extracted As VelratoInvoiceItemInputExtractionResult,
                                            ByVal logContext As SilaAiLogContext)
         If draft Is Nothing OrElse extracted Is Nothing Then
             Return
         End If
         If draft.Items Is Nothing Then
-            draft.Items = New List(Of SilaInvoiceEntryLineDraft)()
+            draft.Items = New List(Of VelratoInvoiceEntryLineDraft)()
         End If
 
         If extracted.StructuredItems IsNot Nothing AndAlso extracted.StructuredItems.Count > 0 Then
@@ -164,7 +164,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         End If
 
         If ShouldUseAiItemExtractionFirst(extracted) Then
-            Dim aiItems As List(Of SilaInvoiceExtractedItemLine) = SilaInvoiceItemInputExtractor.TryExtractItemsWithAi(extracted.ExtractedText, logContext)
+            Dim aiItems As List(Of VelratoInvoiceExtractedItemLine) = SilaInvoiceItemInputExtractor.TryExtractItemsWithAi(extracted.ExtractedText, logContext)
             If aiItems IsNot Nothing AndAlso aiItems.Count > 0 Then
                 ApplyStructuredItems(draft, aiItems, logContext)
                 Return
@@ -179,7 +179,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' column-header words. The English checks ignore case and match inside longer words, so
     ''' "subtotal" counts as "total".
     ''' </summary>
-    Private Shared Function ShouldUseAiItemExtractionFirst(ByVal extracted As SilaInvoiceItemInputExtractionResult) As Boolean
+    Private Shared Function ShouldUseAiItemExtractionFirst(ByVal extracted As VelratoInvoiceItemInputExtractionResult) As Boolean
         If extracted Is Nothing Then
             Return False
         End If
@@ -235,17 +235,17 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Return False
     End Function
 
-    Private Shared Sub ApplyStructuredItems(ByVal draft As SilaInvoiceEntryDraft,
-                                            ByVal items As IEnumerable(Of SilaInvoiceExtractedItemLine),
+    Private Shared Sub ApplyStructuredItems(ByVal draft As VelratoInvoiceEntryDraft,
+                                            ByVal items As IEnumerable(Of VelratoInvoiceExtractedItemLine),
                                             ByVal logContext As SilaAiLogContext)
         If draft Is Nothing OrElse items Is Nothing Then
             Return
         End If
         If draft.Items Is Nothing Then
-            draft.Items = New List(Of SilaInvoiceEntryLineDraft)()
+            draft.Items = New List(Of VelratoInvoiceEntryLineDraft)()
         End If
 
-        For Each source As SilaInvoiceExtractedItemLine In items
+        For Each source As VelratoInvoiceExtractedItemLine In items
             If source Is Nothing Then
                 Continue For
             End If
@@ -256,7 +256,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
             End If
 
             Dim quantity As Decimal = If(source.Quantity <= 0D, 1D, Math.Round(source.Quantity, 3))
-            Dim parsedQuantity As SilaInvoiceEntryLineDraft = Nothing
+            Dim parsedQuantity As VelratoInvoiceEntryLineDraft = Nothing
             ' When the item text carries its own quantity, for example ItemText "sugar x 3" with
             ' Quantity 1, the line becomes item "sugar" with quantity 3. The parsed quantity only
             ' overrides when it is positive.
@@ -270,7 +270,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                 End If
             End If
 
-            Dim line As New SilaInvoiceEntryLineDraft() With {
+            Dim line As New VelratoInvoiceEntryLineDraft() With {
                 .RawText = If(source.SourceLine, itemText),
                 .OriginalLineText = If(source.SourceLine, itemText),
                 .LineIndex = draft.Items.Count + 1,
@@ -329,9 +329,9 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' Splits on Arabic or Latin commas and semicolons, then on the conjunction و. currentLine is
     ''' ByRef and ends on the last item added, so quantity lines that follow attach to it.
     ''' </summary>
-    Private Shared Sub AddItemTextParts(ByVal draft As SilaInvoiceEntryDraft,
+    Private Shared Sub AddItemTextParts(ByVal draft As VelratoInvoiceEntryDraft,
                                         ByVal segment As String,
-                                        ByRef currentLine As SilaInvoiceEntryLineDraft,
+                                        ByRef currentLine As VelratoInvoiceEntryLineDraft,
                                         Optional ByVal logContext As SilaAiLogContext = Nothing)
         If draft Is Nothing Then
             Return
@@ -371,7 +371,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                 End If
 
                 Dim partText As String = If(headline = "item", TemplateLineValue(part), part)
-                Dim parsed As SilaInvoiceEntryLineDraft = ParseItemSegment(partText, logContext)
+                Dim parsed As VelratoInvoiceEntryLineDraft = ParseItemSegment(partText, logContext)
                 If parsed.ItemText = "" Then
                     Continue For
                 End If
@@ -386,7 +386,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' <summary>
     ''' Unparseable, zero or negative quantities leave the line unchanged.
     ''' </summary>
-    Private Shared Sub ApplyLineQuantity(ByVal line As SilaInvoiceEntryLineDraft,
+    Private Shared Sub ApplyLineQuantity(ByVal line As VelratoInvoiceEntryLineDraft,
                                          ByVal value As String)
         If line Is Nothing Then
             Return
@@ -399,7 +399,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         End If
     End Sub
 
-    Private Shared Sub ApplyLinePrice(ByVal line As SilaInvoiceEntryLineDraft,
+    Private Shared Sub ApplyLinePrice(ByVal line As VelratoInvoiceEntryLineDraft,
                                       ByVal value As String)
         If line Is Nothing Then
             Return
@@ -435,7 +435,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' The name is captured lazily up to an items keyword or the end of the text. The fallback
     ''' pattern runs only when the first pass leaves AccountText blank.
     ''' </summary>
-    Private Shared Sub ExtractAccountText(ByVal draft As SilaInvoiceEntryDraft, ByVal text As String)
+    Private Shared Sub ExtractAccountText(ByVal draft As VelratoInvoiceEntryDraft, ByVal text As String)
         Dim match As Match = Regex.Match(text, "(?:باسم|للعميل|لعميل|للزبون|لزبون|من\s+المورد|من)\s+(.+?)(?=\s+(?:وفيها|فيها|بها|الأصناف|الاصناف|أصناف|اصناف|صنف)\b|$)", RegexOptions.IgnoreCase)
         If match.Success Then
             draft.AccountText = CleanAccountPhrase(match.Groups(1).Value)
@@ -450,7 +450,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         End If
     End Sub
 
-    Private Shared Sub ExtractItems(ByVal draft As SilaInvoiceEntryDraft,
+    Private Shared Sub ExtractItems(ByVal draft As VelratoInvoiceEntryDraft,
                                     ByVal text As String,
                                     ByVal logContext As SilaAiLogContext)
         ' Singleline lets the capture run past line breaks, so everything after the first items
@@ -479,7 +479,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                 Continue For
             End If
 
-            Dim parsed As SilaInvoiceEntryLineDraft = ParseItemSegment(segment, logContext)
+            Dim parsed As VelratoInvoiceEntryLineDraft = ParseItemSegment(segment, logContext)
             If parsed.ItemText = "" Then
                 Continue For
             End If
@@ -494,8 +494,8 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' The later steps still run after an operator form has set the quantity, so a number left in
     ''' the item text replaces that quantity.
     ''' </summary>
-    Private Shared Function ParseItemSegment(ByVal segment As String, Optional ByVal logContext As SilaAiLogContext = Nothing) As SilaInvoiceEntryLineDraft
-        Dim line As New SilaInvoiceEntryLineDraft() With {
+    Private Shared Function ParseItemSegment(ByVal segment As String, Optional ByVal logContext As SilaAiLogContext = Nothing) As VelratoInvoiceEntryLineDraft
+        Dim line As New VelratoInvoiceEntryLineDraft() With {
             .RawText = segment
         }
         line.OriginalLineText = segment
@@ -630,7 +630,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' Only the first discount number is taken. Without one, draft.Discount keeps its current
     ''' value.
     ''' </summary>
-    Private Shared Sub ExtractDiscount(ByVal draft As SilaInvoiceEntryDraft, ByVal text As String)
+    Private Shared Sub ExtractDiscount(ByVal draft As VelratoInvoiceEntryDraft, ByVal text As String)
         Dim match As Match = Regex.Match(NormalizeDigits(text), "(?:خصم|الخصم)\s*([0-9]+(?:[.,][0-9]+)?)", RegexOptions.IgnoreCase)
         Dim discount As Decimal = 0D
         If match.Success AndAlso TryParseDecimal(match.Groups(1).Value, discount) Then

@@ -3,19 +3,19 @@ Imports System.Text.RegularExpressions
 Imports System.Data.SqlClient
 
 Partial Public NotInheritable Class SilaInvoiceEntryService
-    Private Shared Sub ExtractStoreText(ByVal draft As SilaInvoiceEntryDraft, ByVal text As String)
+    Private Shared Sub ExtractStoreText(ByVal draft As VelratoInvoiceEntryDraft, ByVal text As String)
         ' The lazy capture stops at the next known keyword or at the end of the text, so the store
         ' name may contain spaces.
         Dim pattern As String = "(?:مخزن|المخزن)\s+(.+?)(?=\s+(?:وفيها|فيها|بها|الأصناف|الاصناف|مركز|عملة|بالدينار|خصم|بيان)\b|$)"
         Dim found As Match = Regex.Match(text, pattern, RegexOptions.IgnoreCase)
         If found.Success Then draft.StoreText = found.Groups(1).Value.Trim
     End Sub
-    Private Shared Sub ExtractCostCenterText(ByVal draft As SilaInvoiceEntryDraft, ByVal text As String)
+    Private Shared Sub ExtractCostCenterText(ByVal draft As VelratoInvoiceEntryDraft, ByVal text As String)
         Dim pattern As String = "(?:مركز\s+تكلفة|مركز\s+كلفة|تكلفة)\s+(.+?)(?=\s+(?:وفيها|فيها|بها|الأصناف|الاصناف|مخزن|عملة|بالدينار|خصم|بيان)\b|$)"
         Dim found As Match = Regex.Match(text, pattern, RegexOptions.IgnoreCase)
         If found.Success Then draft.CostCenterText = found.Groups(1).Value.Trim
     End Sub
-    Private Shared Sub ExtractCurrencyText(ByVal draft As SilaInvoiceEntryDraft, ByVal text As String)
+    Private Shared Sub ExtractCurrencyText(ByVal draft As VelratoInvoiceEntryDraft, ByVal text As String)
         ' Any mention of the dinar wins over an explicit currency phrase elsewhere in the text.
         If NormalizeForMatch(text).Contains("دينار") Then
             draft.CurrencyText = "دينار"
@@ -29,7 +29,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Dim found As Match = Regex.Match(text, "(?:بيان|ملاحظة|ملاحظه)\s+(.+)$", RegexOptions.IgnoreCase)
         Return If(found.Success, CleanNote(found.Groups(1).Value), "")
     End Function
-    Private Shared Sub ApplyDraftEditText(ByVal draft As SilaInvoiceEntryDraft, ByVal text As String)
+    Private Shared Sub ApplyDraftEditText(ByVal draft As VelratoInvoiceEntryDraft, ByVal text As String)
         Dim normalized As String = NormalizeForMatch(text)
         ' Only one field changes per message, checked in this order. A text that mentions both the
         ' discount and the note updates only the discount.
@@ -63,15 +63,15 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' Each line is rounded to 3 places before summing, so the total matches the shown line totals.
     ''' Example: two lines of 1.0004 give 2.000, not the 2.001 an unrounded sum would round to.
     ''' </summary>
-    Private Shared Function ComputeTotal(ByVal draft As SilaInvoiceEntryDraft) As Decimal
+    Private Shared Function ComputeTotal(ByVal draft As VelratoInvoiceEntryDraft) As Decimal
         Dim total As Decimal = 0D
         If draft Is Nothing OrElse draft.Items Is Nothing Then Return total
-        For Each line As SilaInvoiceEntryLineDraft In draft.Items
+        For Each line As VelratoInvoiceEntryLineDraft In draft.Items
             If line IsNot Nothing Then total += Decimal.Round(line.LineTotal, 3)
         Next
         Return Decimal.Round(total, 3)
     End Function
-    Private Shared Function ComputeNet(ByVal draft As SilaInvoiceEntryDraft) As Decimal
+    Private Shared Function ComputeNet(ByVal draft As VelratoInvoiceEntryDraft) As Decimal
         ' A negative discount counts as zero, and the net never goes below zero. Example: total
         ' 50.000 with discount 70 gives 0.000. The draft must not be Nothing here.
         Return Decimal.Round(Math.Max(0D, ComputeTotal(draft) - Math.Max(0D, draft.Discount)), 3)
@@ -203,14 +203,14 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         If row Is Nothing OrElse Not row.Table.Columns.Contains(columnName) Then Return ""
         Return Convert.ToString(row(columnName)).Trim
     End Function
-    Private Shared Function FindFirstUnresolvedItemIndex(ByVal draft As SilaInvoiceEntryDraft) As Integer
+    Private Shared Function FindFirstUnresolvedItemIndex(ByVal draft As VelratoInvoiceEntryDraft) As Integer
         If draft Is Nothing OrElse draft.Items Is Nothing Then Return -1
         For i As Integer = 0 To draft.Items.Count - 1
             If draft.Items(i) IsNot Nothing AndAlso draft.Items(i).ItemId <= 0 Then Return i
         Next
         Return -1
     End Function
-    Private Shared Function FindFirstMissingPriceIndex(ByVal draft As SilaInvoiceEntryDraft) As Integer
+    Private Shared Function FindFirstMissingPriceIndex(ByVal draft As VelratoInvoiceEntryDraft) As Integer
         If draft Is Nothing OrElse draft.Items Is Nothing Then Return -1
         For i As Integer = 0 To draft.Items.Count - 1
             If draft.Items(i) IsNot Nothing AndAlso Not draft.Items(i).Price.HasValue Then Return i
@@ -220,20 +220,20 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' <summary>
     ''' A zero or negative price or line total counts as missing, as well as an absent price.
     ''' </summary>
-    Private Shared Function FindFirstMissingOrZeroPriceIndex(ByVal draft As SilaInvoiceEntryDraft) As Integer
+    Private Shared Function FindFirstMissingOrZeroPriceIndex(ByVal draft As VelratoInvoiceEntryDraft) As Integer
         If draft Is Nothing OrElse draft.Items Is Nothing Then Return -1
         For i As Integer = 0 To draft.Items.Count - 1
-            Dim line As SilaInvoiceEntryLineDraft = draft.Items(i)
+            Dim line As VelratoInvoiceEntryLineDraft = draft.Items(i)
             If line IsNot Nothing AndAlso (Not line.Price.HasValue OrElse line.Price.Value <= 0D OrElse line.LineTotal <= 0D) Then Return i
         Next
         Return -1
     End Function
-    Friend Shared Function SavePharmacyPendingInvoice(ByVal draft As SilaInvoiceEntryDraft, ByVal prescriptionId As Long, ByRef message As String) As SilaInvoiceEntrySaveResult
+    Friend Shared Function SavePharmacyPendingInvoice(ByVal draft As VelratoInvoiceEntryDraft, ByVal prescriptionId As Long, ByRef message As String) As VelratoInvoiceEntrySaveResult
         ' Totals are computed before validation so that the checks see the current line totals.
         message = "" : ComputeTotals(draft, Nothing) : If Not ValidateDraft(draft, message, Nothing) Then Return Nothing
         Dim cs As String = SilaSqlExecutor.GetConnectionString
         If String.IsNullOrWhiteSpace(cs) Then message = "تعذر قراءة اتصال قاعدة البيانات." : Return Nothing
-        Dim result As New SilaInvoiceEntrySaveResult
+        Dim result As New VelratoInvoiceEntrySaveResult
         Dim userId As Integer = SafeCurrentUserId()
         Dim stamp As DateTime = DateTime.Now
         Dim total As Decimal = Decimal.Round(ComputeTotal(draft), 3)
@@ -268,7 +268,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                     ' 1) with zero discount and no payment, so the net equals the total.
                     Dim fatora As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {{"FatoraID", result.FatoraID}, {"QaidID", 0}, {"DocumentType", draft.SheetId}, {"DocumentNo", no}, {"DocumentDate", stamp.Date}, {"TreeID", draft.AccountId}, {"TreeCostID", draft.CostCenterId}, {"FromTreeCostID", 0}, {"ToTreeCostID", 0}, {"FatoraSarType", draft.FatoraSarType}, {"FatoraType", 0}, {"FatoraNote", CleanNote(draft.Note)}, {"FatoraTotal", localTotal}, {"FatoraAlkhasm", 0D}, {"FatoraAlsafy", localTotal}, {"FatoraAlmadfo", 0}, {"FatoraAlbaqy", 0}, {"CurrFatoraTotal", total}, {"CurrFatoraAlkhasm", 0D}, {"CurrFatoraAlsafy", total}, {"CurrFatoraAlmadfo", 0}, {"CurrFatoraAlbaqy", 0}, {"CurrID", draft.CurrID}, {"CurrSarf", draft.CurrSarf}, {"DocumentWait", 1}, {"StoreID", draft.StoreId}, {"FromStoreID", 0}, {"ToStoreID", 0}, {"ShippingComID", 0}, {"GarmetraAmalID", 0}, {"TreeID_Mandob", 0}, {"MandobSarNisba", ""}, {"SaveUser", userId}, {"SaveDate", stamp.Date}, {"SaveTime", stamp.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture)}, {"FatoraBusy", 0}, {"Del", 0}, {"FatoraAlmadfoCard", 0}, {"CurrFatoraAlmadfoCard", 0}, {"TreeID_Card", 0}, {"SourcePrescriptionID", prescriptionId}}
                     InsertRow(cn, tx, "TblFatora", fatora, "")
-                    For Each line As SilaInvoiceEntryLineDraft In draft.Items : InsertInvoiceLine(cn, tx, draft, result, line, stamp) : Next
+                    For Each line As VelratoInvoiceEntryLineDraft In draft.Items : InsertInvoiceLine(cn, tx, draft, result, line, stamp) : Next
                     tx.Commit()
                 Catch ex As Exception
                     ' The rollback is guarded because the transaction may already be unusable
@@ -281,7 +281,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         End Using
         Return result
     End Function
-    Friend Shared Function ReplacePharmacyPendingLines(ByVal fatoraId As Long, ByVal documentType As Long, ByVal draft As SilaInvoiceEntryDraft, ByRef message As String) As Boolean
+    Friend Shared Function ReplacePharmacyPendingLines(ByVal fatoraId As Long, ByVal documentType As Long, ByVal draft As VelratoInvoiceEntryDraft, ByRef message As String) As Boolean
         message = "" : ComputeTotals(draft, Nothing) : If Not ValidateDraft(draft, message, Nothing) Then Return False
         Dim cs As String = SilaSqlExecutor.GetConnectionString
         Dim userId As Integer = SafeCurrentUserId(), stamp As DateTime = DateTime.Now
@@ -306,8 +306,8 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                     Using del As New SqlCommand("DELETE FROM dbo.TblFatoraHaraka WHERE FatoraID=@f AND DocumentType=@t", cn, tx)
                         del.Parameters.Add("@f", SqlDbType.BigInt).Value = fatoraId : del.Parameters.Add("@t", SqlDbType.BigInt).Value = documentType : del.ExecuteNonQuery()
                     End Using
-                    Dim result As New SilaInvoiceEntrySaveResult With {.FatoraID = CInt(fatoraId), .DocumentType = CInt(documentType)}
-                    For Each line As SilaInvoiceEntryLineDraft In draft.Items : InsertInvoiceLine(cn, tx, draft, result, line, stamp) : Next
+                    Dim result As New VelratoInvoiceEntrySaveResult With {.FatoraID = CInt(fatoraId), .DocumentType = CInt(documentType)}
+                    For Each line As VelratoInvoiceEntryLineDraft In draft.Items : InsertInvoiceLine(cn, tx, draft, result, line, stamp) : Next
                     ' Only totals, note and edit stamps change here; the discount columns are left
                     ' as they are. The edit date and time come from the server clock, while the
                     ' lines use the local stamp.
@@ -328,7 +328,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         If mainFormType <> 1 AndAlso mainFormType <> 2 Then Return SilaProcessResult.CreateFailure("المساعد ينشئ فاتورة مبيعات أو مشتريات فقط.", "")
         If lines Is Nothing OrElse lines.Count = 0 Then Return SilaProcessResult.CreateFailure("الفاتورة تحتاج صنفًا واحدًا على الأقل.", "")
         ' The discount is rounded to 3 places, and negative values become 0.
-        Dim draft As New SilaInvoiceEntryDraft With {.ChatId = chatId, .MainFormType = mainFormType, .DocumentKind = DocumentKindFromMainFormType(mainFormType), .OriginalText = If(mainFormType = 1, "فاتورة مبيعات ", "فاتورة مشتريات ") & If(note, "").Trim, .Note = If(note, "").Trim, .Discount = Math.Max(0D, Decimal.Round(discount, 3))}
+        Dim draft As New VelratoInvoiceEntryDraft With {.ChatId = chatId, .MainFormType = mainFormType, .DocumentKind = DocumentKindFromMainFormType(mainFormType), .OriginalText = If(mainFormType = 1, "فاتورة مبيعات ", "فاتورة مشتريات ") & If(note, "").Trim, .Note = If(note, "").Trim, .Discount = Math.Max(0D, Decimal.Round(discount, 3))}
         If accountId > 0 Then
             Dim account As SilaInvoiceAccountInfo = LoadAccountById(accountId, logContext)
             If account Is Nothing Then Return SilaProcessResult.CreateFailure("الحساب رقم " & accountId.ToString(Globalization.CultureInfo.InvariantCulture) & " غير موجود أو غير متاح لك.", "")
@@ -343,7 +343,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
             If item Is Nothing Then Return SilaProcessResult.CreateFailure("الصنف رقم " & line.ItemId.ToString(Globalization.CultureInfo.InvariantCulture) & " غير موجود أو غير متاح.", "")
             ' A missing or non-positive price is stored as no price, so the missing-price checks
             ' will ask for it later.
-            draft.Items.Add(New SilaInvoiceEntryLineDraft With {.FatoraKmia = Decimal.Round(line.Quantity, 3), .ItemText = item.ItemName, .Price = If(line.Price.HasValue AndAlso line.Price.Value > 0D, CType(Decimal.Round(line.Price.Value, 3), Decimal?), CType(Nothing, Decimal?))})
+            draft.Items.Add(New VelratoInvoiceEntryLineDraft With {.FatoraKmia = Decimal.Round(line.Quantity, 3), .ItemText = item.ItemName, .Price = If(line.Price.HasValue AndAlso line.Price.Value > 0D, CType(Decimal.Round(line.Price.Value, 3), Decimal?), CType(Nothing, Decimal?))})
             ApplyItem(draft, draft.Items.Count - 1, item, logContext)
         Next
         Return ContinueDraft(chatId, draft, logContext)

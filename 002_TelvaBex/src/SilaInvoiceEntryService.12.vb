@@ -9,7 +9,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' exist.
     ''' </summary>
     Private Shared Sub RefreshWebItemCommissions(c As SqlConnection, tx As SqlTransaction,
-                                                 result As SilaInvoiceEntrySaveResult,
+                                                 result As VelratoInvoiceEntrySaveResult,
                                                  mainFormType As Integer, actor As Integer)
         If mainFormType <> 1 Then Exit Sub
         Dim flags = ExecuteDataTable(c, tx,
@@ -81,7 +81,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Next
     End Sub
 
-    Private Shared Sub SaveWebExpenses(c As SqlConnection, tx As SqlTransaction, result As SilaInvoiceEntrySaveResult,
+    Private Shared Sub SaveWebExpenses(c As SqlConnection, tx As SqlTransaction, result As VelratoInvoiceEntrySaveResult,
                                        expenses As WebInvoiceExpenses)
         If expenses Is Nothing Then Exit Sub
         Dim existing = SilaInvoiceExpenseService.LoadLines(c, tx, result.FatoraID, result.DocumentType)
@@ -107,9 +107,9 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
             ' are left out of the map.
             If expenses.Mode = SilaInvoiceExpenseAllocationMode.ByPercentage AndAlso
                expenses.LinePercents.Any(Function(p As Decimal?) p.HasValue) Then
-                Dim percents As New Dictionary(Of Long, SilaInvoiceExpenseAllocationInput)()
+                Dim percents As New Dictionary(Of Long, VelratoInvoiceExpenseAllocationInput)()
                 For i = 0 To result.LineIds.Count - 1
-                    If expenses.LinePercents(i).HasValue Then percents(result.LineIds(i)) = New SilaInvoiceExpenseAllocationInput() With {
+                    If expenses.LinePercents(i).HasValue Then percents(result.LineIds(i)) = New VelratoInvoiceExpenseAllocationInput() With {
                         .Percent = expenses.LinePercents(i).Value}
                 Next
                 SilaInvoiceExpenseService.SaveAllocationInputs(c, tx, result.FatoraID, result.DocumentType, percents)
@@ -185,7 +185,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     End Sub
 
     Private Shared Sub PostWebDocument(c As SqlConnection, tx As SqlTransaction,
-                                       result As SilaInvoiceEntrySaveResult, actor As Integer, cashBoxId As Integer)
+                                       result As VelratoInvoiceEntrySaveResult, actor As Integer, cashBoxId As Integer)
         Dim formType = ExecuteDataTable(c, tx, "SELECT DocumentType FROM TblSheet WHERE SheetID=@s",
             New SqlParameter("@s", result.DocumentType))
         ' Only sheets of type 2 or 4 with TreeJardType = 1 take the atomic purchase path.
@@ -203,7 +203,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     End Sub
 
     Private Shared Sub PostWebPurchaseAtomic(c As SqlConnection, tx As SqlTransaction,
-                                             result As SilaInvoiceEntrySaveResult, actor As Integer, cashBoxId As Integer)
+                                             result As VelratoInvoiceEntrySaveResult, actor As Integer, cashBoxId As Integer)
         ' UPDLOCK,HOLDLOCK keeps the header row locked until the transaction ends, so the snapshot
         ' and posting see the same header.
         Dim raw = ExecuteDataTable(c, tx,
@@ -253,7 +253,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' For a walk-in sale, paid is net minus card, so remaining is 0. Otherwise paid and card are 0
     ''' and remaining equals net.
     ''' </summary>
-    Friend Shared Function WebInvoiceHeaderAmounts(draft As SilaInvoiceEntryDraft, walkIn As Boolean, cardAmount As Decimal) As WebInvoiceAmounts
+    Friend Shared Function WebInvoiceHeaderAmounts(draft As VelratoInvoiceEntryDraft, walkIn As Boolean, cardAmount As Decimal) As WebInvoiceAmounts
         Dim total = Decimal.Round(draft.Items.Sum(Function(l) l.LineTotal), 3),
             netTotal = Decimal.Round(total - draft.Discount, 3),
             rate = draft.CurrSarf, card = If(walkIn, cardAmount, 0D),
@@ -264,8 +264,8 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
             .LocalNet = Decimal.Round(netTotal * rate, 3), .LocalPaid = Decimal.Round(paid * rate, 3),
             .LocalCard = Decimal.Round(card * rate, 3), .LocalRemaining = Decimal.Round((netTotal - paid - card) * rate, 3)}
     End Function
-    Private Shared Sub InsertWebSerials(c As SqlConnection, tx As SqlTransaction, draft As SilaInvoiceEntryDraft,
-                                        result As SilaInvoiceEntrySaveResult, line As SilaInvoiceEntryLineDraft, idNumber As Long)
+    Private Shared Sub InsertWebSerials(c As SqlConnection, tx As SqlTransaction, draft As VelratoInvoiceEntryDraft,
+                                        result As VelratoInvoiceEntrySaveResult, line As VelratoInvoiceEntryLineDraft, idNumber As Long)
         ' A null or empty list inserts nothing. Each serial becomes one row, with the purchase or
         ' sale quantity flag set to 1 by document kind.
         If line.Serials Is Nothing OrElse line.Serials.Count = 0 Then Exit Sub
@@ -277,7 +277,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Next
     End Sub
 
-    Private Shared Function LoadWebInvoicePostingContext(c As SqlConnection, tx As SqlTransaction, result As SilaInvoiceEntrySaveResult, cashBoxId As Integer) As SilaInvoiceApprovalContext
+    Private Shared Function LoadWebInvoicePostingContext(c As SqlConnection, tx As SqlTransaction, result As VelratoInvoiceEntrySaveResult, cashBoxId As Integer) As SilaInvoiceApprovalContext
         Dim ctx = LoadApprovalContextForUpdate(c, tx, New SilaInvoiceApprovalDraft() With {.FatoraID = result.FatoraID, .SheetId = result.DocumentType})
         ' Only these main form types can be posted from the web.
         If ctx Is Nothing OrElse

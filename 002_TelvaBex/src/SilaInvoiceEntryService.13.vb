@@ -6,7 +6,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' Posts an existing web draft inside the caller's transaction. It fails when the document
     ''' is missing, deleted or already posted.
     ''' </summary>
-    Friend Shared Function ApproveWebInvoice(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, sheetId As Integer, fatoraId As Integer, actor As Integer) As SilaInvoiceEntrySaveResult
+    Friend Shared Function ApproveWebInvoice(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, sheetId As Integer, fatoraId As Integer, actor As Integer) As VelratoInvoiceEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
         SilaStoreRepository.DemandWritable(c, tx)
         ' UPDLOCK with HOLDLOCK keeps the header locked until the transaction ends. This stops
@@ -19,12 +19,12 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Dim accountChosen = ReadInt(header.Rows(0), "TreeID") <= 0
         Dim cashBoxId = If(accountChosen, ReadInt(header.Rows(0), "TreeID_Khazena"), 0)
         If accountChosen AndAlso cashBoxId <= 0 Then Throw New InvalidOperationException("WEB_ACCOUNT_UNAVAILABLE")
-        Dim result As New SilaInvoiceEntrySaveResult With {.DocumentType = sheetId, .FatoraID = fatoraId, .DocumentNo = ReadString(header.Rows(0), "DocumentNo"), .QaidID = ReadInt(header.Rows(0), "QaidID")}
+        Dim result As New VelratoInvoiceEntrySaveResult With {.DocumentType = sheetId, .FatoraID = fatoraId, .DocumentNo = ReadString(header.Rows(0), "DocumentNo"), .QaidID = ReadInt(header.Rows(0), "QaidID")}
         PostWebDraft(c, tx, result, actor, cashBoxId)
         Return result
     End Function
 
-    Private Shared Sub PostWebDraft(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, result As SilaInvoiceEntrySaveResult, actor As Integer, cashBoxId As Integer)
+    Private Shared Sub PostWebDraft(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, result As VelratoInvoiceEntrySaveResult, actor As Integer, cashBoxId As Integer)
         ' A TblQaid row already tied to this document blocks posting, even when the header
         ' still shows it as a draft.
         If ReadInt(ExecuteDataTable(c, tx, "SELECT COUNT(*) N FROM TblQaid WHERE DocumentID=@f AND DocumentType=@s", New SqlClient.SqlParameter("@f", result.FatoraID), New SqlClient.SqlParameter("@s", result.DocumentType)).Rows(0), "N") > 0 Then Throw New InvalidOperationException("WEB_POSTING_CONTEXT")
@@ -35,7 +35,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' Creates a new stock document as a draft, writes its lines and expenses, and posts it
     ''' only when asked and the asserted totals agree.
     ''' </summary>
-    Friend Shared Function SaveWebStockDocument(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, draft As SilaInvoiceEntryDraft, actor As Integer, shift As Long, toStoreId As Integer, approveOrder As Boolean, approverCashBoxId As Integer, Optional headerExtras As IDictionary(Of String, Object) = Nothing, Optional expenses As WebInvoiceExpenses = Nothing, Optional inTransit As Boolean = False, Optional documentDate As Date? = Nothing, Optional asserted As SilaWebRequests.SilaWebAssertedTotals = Nothing) As SilaInvoiceEntrySaveResult
+    Friend Shared Function SaveWebStockDocument(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, draft As VelratoInvoiceEntryDraft, actor As Integer, shift As Long, toStoreId As Integer, approveOrder As Boolean, approverCashBoxId As Integer, Optional headerExtras As IDictionary(Of String, Object) = Nothing, Optional expenses As WebInvoiceExpenses = Nothing, Optional inTransit As Boolean = False, Optional documentDate As Date? = Nothing, Optional asserted As SilaWebRequests.SilaWebAssertedTotals = Nothing) As VelratoInvoiceEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
         If draft Is Nothing OrElse draft.Items Is Nothing OrElse draft.Items.Count = 0 Then Throw New InvalidOperationException("WEB_LINES_REQUIRED")
         Select Case draft.MainFormType
@@ -69,7 +69,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         ' rollback releases it. A wait longer than 20000 ms returns a negative code and raises
         ' error 51420.
         ExecuteNonQuery(c, tx, "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource=@res,@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=20000; IF @r<0 THROW 51420,'WEB_DOCUMENT_NUMBER_BUSY',1;", New SqlClient.SqlParameter("@res", "Sila:WebDocNo:" & draft.SheetId.ToString(Globalization.CultureInfo.InvariantCulture)))
-        Dim result As New SilaInvoiceEntrySaveResult With {.DocumentType = draft.SheetId}
+        Dim result As New VelratoInvoiceEntrySaveResult With {.DocumentType = draft.SheetId}
         ' Inserting a row into the numbering table is what produces the new FatoraID identity
         ' value.
         result.FatoraID = CInt(InsertRow(c, tx, numberTable, New Dictionary(Of String, Object) From {{"SaveUser", actor}}, "FatoraID"))
@@ -118,7 +118,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         If approveOrder AndAlso result.TotalsDiffer Is Nothing Then PostOrHoldDesktop(c, tx, result, Sub() PostWebDraft(c, tx, result, actor, approverCashBoxId))
         Return result
     End Function
-    Private Shared Function WebStockHeaderValues(draft As SilaInvoiceEntryDraft, toStoreId As Integer, transfer As Boolean, Optional inTransit As Boolean = False) As Dictionary(Of String, Object)
+    Private Shared Function WebStockHeaderValues(draft As VelratoInvoiceEntryDraft, toStoreId As Integer, transfer As Boolean, Optional inTransit As Boolean = False) As Dictionary(Of String, Object)
         ' Totals are rounded to 3 places. For example, lines of 10.1234 and 5 give 15.123;
         ' with a discount of 1.5 the net is 13.623; at a rate of 2, FatoraAlsafy is 27.246.
         Dim total As Decimal = Decimal.Round(draft.Items.Sum(Function(l) l.LineTotal), 3)
@@ -136,7 +136,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         }
     End Function
 
-    Private Shared Sub InsertWebStockLines(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, draft As SilaInvoiceEntryDraft, result As SilaInvoiceEntrySaveResult, now As Date, toStoreId As Integer, transfer As Boolean)
+    Private Shared Sub InsertWebStockLines(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, draft As VelratoInvoiceEntryDraft, result As VelratoInvoiceEntrySaveResult, now As Date, toStoreId As Integer, transfer As Boolean)
         For Each line In draft.Items
             If transfer Then
                 ' For transfers, serials are attached to the id returned for the outgoing
@@ -155,7 +155,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' Rewrites the header and lines of a draft document in place and can approve it
     ''' afterwards.
     ''' </summary>
-    Friend Shared Function ReplaceWebStockDocument(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, sheetId As Integer, fatoraId As Integer, draft As SilaInvoiceEntryDraft, actor As Integer, toStoreId As Integer, approve As Boolean, approverCashBoxId As Integer, Optional headerExtras As IDictionary(Of String, Object) = Nothing, Optional nativeIds As IList(Of Long) = Nothing, Optional expenses As WebInvoiceExpenses = Nothing, Optional inTransit As Boolean = False) As SilaInvoiceEntrySaveResult
+    Friend Shared Function ReplaceWebStockDocument(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, sheetId As Integer, fatoraId As Integer, draft As VelratoInvoiceEntryDraft, actor As Integer, toStoreId As Integer, approve As Boolean, approverCashBoxId As Integer, Optional headerExtras As IDictionary(Of String, Object) = Nothing, Optional nativeIds As IList(Of Long) = Nothing, Optional expenses As WebInvoiceExpenses = Nothing, Optional inTransit As Boolean = False) As VelratoInvoiceEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
         SilaStoreRepository.DemandWritable(c, tx)
         If draft Is Nothing OrElse draft.Items Is Nothing OrElse draft.Items.Count = 0 Then Throw New InvalidOperationException("WEB_LINES_REQUIRED")
@@ -174,7 +174,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Dim header = ExecuteDataTable(c, tx, "SELECT DocumentNo,ISNULL(DocumentWait,0) DocumentWait,ISNULL(Del,0) Del,ISNULL(QaidID,0) QaidID,ISNULL(StoreID,0) HeaderStoreID FROM TblFatora WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@f AND DocumentType=@s", New SqlClient.SqlParameter("@f", fatoraId), New SqlClient.SqlParameter("@s", sheetId))
         ' The document must still exist, must not be deleted, and must still be a draft.
         If header.Rows.Count <> 1 OrElse ReadInt(header.Rows(0), "Del") <> 0 OrElse ReadInt(header.Rows(0), "DocumentWait") <> 1 Then Throw New InvalidOperationException("WEB_DOCUMENT_CHANGED")
-        Dim result As New SilaInvoiceEntrySaveResult With {.DocumentType = sheetId, .FatoraID = fatoraId, .DocumentNo = ReadString(header.Rows(0), "DocumentNo"), .QaidID = ReadInt(header.Rows(0), "QaidID")}
+        Dim result As New VelratoInvoiceEntrySaveResult With {.DocumentType = sheetId, .FatoraID = fatoraId, .DocumentNo = ReadString(header.Rows(0), "DocumentNo"), .QaidID = ReadInt(header.Rows(0), "QaidID")}
         Dim oldHeaderStore = ReadInt(header.Rows(0), "HeaderStoreID")
 
         Dim now = DateTime.Now
@@ -237,7 +237,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         ' draft.
         ExecuteNonQuery(c, tx, "UPDATE TblFatora SET " & String.Join(",", sets) & " WHERE FatoraID=@f AND DocumentType=@s AND ISNULL(Del,0)=0 AND ISNULL(DocumentWait,0)=1", pars.ToArray())
     End Sub
-    Private Shared Function WebLineUpdateValues(draft As SilaInvoiceEntryDraft, line As SilaInvoiceEntryLineDraft, storeId As Integer, kmiaPay As Decimal, kmiaShra As Decimal) As Dictionary(Of String, Object)
+    Private Shared Function WebLineUpdateValues(draft As VelratoInvoiceEntryDraft, line As VelratoInvoiceEntryLineDraft, storeId As Integer, kmiaPay As Decimal, kmiaShra As Decimal) As Dictionary(Of String, Object)
         Dim result As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
             {"ItemID", line.ItemId}, {"ItemName", CleanNote(line.ItemName)}, {"UnitID", line.UnitID}, {"UnitKmia", line.UnitKmia}, {"FatoraKmia", line.FatoraKmia},
             {"MaxUnitKmia", line.Kmia}, {"Kmia", line.Kmia}, {"KmiaShra", kmiaShra}, {"KmiaPay", kmiaPay},
@@ -261,12 +261,12 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Next
         Return False
     End Function
-    Private Shared Function SameStoredLine(row As DataRow, line As SilaInvoiceEntryLineDraft) As Boolean
+    Private Shared Function SameStoredLine(row As DataRow, line As VelratoInvoiceEntryLineDraft) As Boolean
         ' Lines match on item, unit, FatoraKmia and a price rounded to 3 places. A null price
         ' counts as 0.
         Return ReadInt(row, "ItemID") = line.ItemId AndAlso ReadInt(row, "UnitID") = line.UnitID AndAlso ToDecimal(row("FatoraKmia")) = line.FatoraKmia AndAlso ToDecimal(row("CurrSar")) = Decimal.Round(If(line.Price, 0D), 3)
     End Function
-    Private Shared Sub UpdateWebLineRow(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, idNumber As Long, values As Dictionary(Of String, Object), saveResult As SilaInvoiceEntrySaveResult)
+    Private Shared Sub UpdateWebLineRow(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, idNumber As Long, values As Dictionary(Of String, Object), saveResult As VelratoInvoiceEntrySaveResult)
         Dim filtered = FilterValuesForTable(c, tx, "TblFatoraHaraka", values)
         Dim sets As New List(Of String), pars As New List(Of SqlClient.SqlParameter), n As Integer = 0
         For Each pair In filtered

@@ -11,7 +11,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         ExecuteNonQuery(c, tx, "IF OBJECT_ID(N'dbo.TblSerialNumber',N'U') IS NOT NULL DELETE FROM dbo.TblSerialNumber WHERE ItemIDNumber=@id", New SqlParameter("@id", idNumber))
     End Sub
 
-    Private Shared Sub UpsertWebLines(c As SqlConnection, tx As SqlTransaction, draft As SilaInvoiceEntryDraft, result As SilaInvoiceEntrySaveResult, nativeIds As IList(Of Long), now As Date, insert As Func(Of SilaInvoiceEntryLineDraft, Long), withSerials As Boolean, Optional oldHeaderStoreId As Integer = -1)
+    Private Shared Sub UpsertWebLines(c As SqlConnection, tx As SqlTransaction, draft As VelratoInvoiceEntryDraft, result As VelratoInvoiceEntrySaveResult, nativeIds As IList(Of Long), now As Date, insert As Func(Of VelratoInvoiceEntryLineDraft, Long), withSerials As Boolean, Optional oldHeaderStoreId As Integer = -1)
         ' nativeIds is index-aligned with draft.Items. An id of 0 or less means a new line, and a
         ' positive id must be a visible row of this document.
         If nativeIds.Count <> draft.Items.Count Then Throw New InvalidOperationException("WEB_LINE_IDENTITY_ALIGNMENT")
@@ -61,7 +61,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Next
     End Sub
 
-    Private Shared Sub UpsertWebTransferLines(c As SqlConnection, tx As SqlTransaction, draft As SilaInvoiceEntryDraft, result As SilaInvoiceEntrySaveResult, nativeIds As IList(Of Long), now As Date, toStoreId As Integer)
+    Private Shared Sub UpsertWebTransferLines(c As SqlConnection, tx As SqlTransaction, draft As VelratoInvoiceEntryDraft, result As VelratoInvoiceEntrySaveResult, nativeIds As IList(Of Long), now As Date, toStoreId As Integer)
         If nativeIds.Count <> draft.Items.Count Then Throw New InvalidOperationException("WEB_LINE_IDENTITY_ALIGNMENT")
         Dim rows = ExecuteDataTable(c, tx, "SELECT * FROM TblFatoraHaraka WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@f AND DocumentType=@s ORDER BY IDNumber", New SqlParameter("@f", result.FatoraID), New SqlParameter("@s", result.DocumentType))
         Dim existing As New Dictionary(Of Long, DataRow), seen As New HashSet(Of Long)
@@ -166,14 +166,14 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Next
     End Sub
 
-    Friend Shared Function ApproveWebStockDocument(c As SqlConnection, tx As SqlTransaction, sheetId As Integer, fatoraId As Integer, actor As Integer, approverCashBoxId As Integer) As SilaInvoiceEntrySaveResult
+    Friend Shared Function ApproveWebStockDocument(c As SqlConnection, tx As SqlTransaction, sheetId As Integer, fatoraId As Integer, actor As Integer, approverCashBoxId As Integer) As VelratoInvoiceEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
         SilaStoreRepository.DemandWritable(c, tx)
         Dim rows = ExecuteDataTable(c, tx, "SELECT f.DocumentNo,ISNULL(f.DocumentWait,0) DocumentWait,ISNULL(f.Del,0) Del,ISNULL(f.QaidID,0) QaidID,ISNULL(f.TreeID,0) TreeID,ISNULL(f.TreeID_Khazena,0) TreeID_Khazena,s.DocumentType FormType FROM TblFatora f WITH(UPDLOCK,HOLDLOCK) JOIN TblSheet s ON s.SheetID=f.DocumentType WHERE f.FatoraID=@f AND f.DocumentType=@s", New SqlParameter("@f", fatoraId), New SqlParameter("@s", sheetId))
         If rows.Rows.Count <> 1 OrElse ReadInt(rows.Rows(0), "Del") <> 0 Then Throw New InvalidOperationException("WEB_DOCUMENT_NOT_FOUND")
         ' Only waiting documents can be approved. Deleted ones are reported as not found.
         If ReadInt(rows.Rows(0), "DocumentWait") <> 1 Then Throw New InvalidOperationException("WEB_ALREADY_POSTED")
-        Dim formType = ReadInt(rows.Rows(0), "FormType"), result As New SilaInvoiceEntrySaveResult With {.DocumentType = sheetId, .FatoraID = fatoraId, .DocumentNo = ReadString(rows.Rows(0), "DocumentNo"), .QaidID = ReadInt(rows.Rows(0), "QaidID")}
+        Dim formType = ReadInt(rows.Rows(0), "FormType"), result As New VelratoInvoiceEntrySaveResult With {.DocumentType = sheetId, .FatoraID = fatoraId, .DocumentNo = ReadString(rows.Rows(0), "DocumentNo"), .QaidID = ReadInt(rows.Rows(0), "QaidID")}
         Select Case formType
             ' Order-type forms are only flagged as posted. Types 4, 6, 10, 15 and 16 get full
             ' posting.
@@ -197,7 +197,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Return result
     End Function
 
-    Private Shared Sub PostWebOrderDocument(c As SqlConnection, tx As SqlTransaction, result As SilaInvoiceEntrySaveResult, mainFormType As Integer, cashBoxId As Integer)
+    Private Shared Sub PostWebOrderDocument(c As SqlConnection, tx As SqlTransaction, result As VelratoInvoiceEntrySaveResult, mainFormType As Integer, cashBoxId As Integer)
         ' Repeats the form check because this routine also sets DocumentWait=0 itself.
         Select Case mainFormType
             Case 5, 13, 17, 18
@@ -212,7 +212,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' row at N+1. Later edits and deletes find the incoming row as N+1, so a gap raises SQL error
     ''' 51421 and fails the transaction.
     ''' </summary>
-    Private Shared Function InsertWebTransferPair(c As SqlConnection, tx As SqlTransaction, draft As SilaInvoiceEntryDraft, saveResult As SilaInvoiceEntrySaveResult, line As SilaInvoiceEntryLineDraft, nowValue As Date, toStoreId As Integer) As Long
+    Private Shared Function InsertWebTransferPair(c As SqlConnection, tx As SqlTransaction, draft As VelratoInvoiceEntryDraft, saveResult As VelratoInvoiceEntrySaveResult, line As VelratoInvoiceEntryLineDraft, nowValue As Date, toStoreId As Integer) As Long
         ' A line-level store overrides the header store as the transfer source.
         Dim fromStoreId = If(line.StoreId > 0, line.StoreId, draft.StoreId)
         Dim out = InsertRow(c, tx, "TblFatoraHaraka", WebTransferRow(draft, saveResult, line, nowValue, fromStoreId, line.Kmia, 0D, 0), "IDNumber")
@@ -222,14 +222,14 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Return out
     End Function
 
-    Private Shared Function WebTransferRow(draft As SilaInvoiceEntryDraft, saveResult As SilaInvoiceEntrySaveResult, line As SilaInvoiceEntryLineDraft, nowValue As Date, storeId As Integer, kmiaPay As Decimal, kmiaShra As Decimal, hideRow As Integer) As Dictionary(Of String, Object)
+    Private Shared Function WebTransferRow(draft As VelratoInvoiceEntryDraft, saveResult As VelratoInvoiceEntrySaveResult, line As VelratoInvoiceEntryLineDraft, nowValue As Date, storeId As Integer, kmiaPay As Decimal, kmiaShra As Decimal, hideRow As Integer) As Dictionary(Of String, Object)
         Dim row = WebTransferRowCore(draft, saveResult, line, nowValue, storeId, kmiaPay, kmiaShra, hideRow)
         ' Only the date part of the expiry is stored, and only when an expiry is given.
         If line.ExpiryDate.HasValue Then row("SlahiaDate") = line.ExpiryDate.Value.Date
         Return row
     End Function
 
-    Private Shared Function WebTransferRowCore(draft As SilaInvoiceEntryDraft, saveResult As SilaInvoiceEntrySaveResult, line As SilaInvoiceEntryLineDraft, nowValue As Date, storeId As Integer, kmiaPay As Decimal, kmiaShra As Decimal, hideRow As Integer) As Dictionary(Of String, Object)
+    Private Shared Function WebTransferRowCore(draft As VelratoInvoiceEntryDraft, saveResult As VelratoInvoiceEntrySaveResult, line As VelratoInvoiceEntryLineDraft, nowValue As Date, storeId As Integer, kmiaPay As Decimal, kmiaShra As Decimal, hideRow As Integer) As Dictionary(Of String, Object)
         ' Keys are case-insensitive. Sar is the local price: the stored local price if present,
         ' otherwise price times rate to 3 places, e.g. 2.5 x 3.75 = 9.375. CurrSar keeps 6 places
         ' for exact prices, otherwise 3.

@@ -119,8 +119,8 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     End Sub
 
     Private Shared Function InsertWebCarLine(c As SqlConnection, tx As SqlTransaction,
-                                             draft As SilaInvoiceEntryDraft, result As SilaInvoiceEntrySaveResult,
-                                             line As SilaInvoiceEntryLineDraft, nowValue As DateTime) As Long
+                                             draft As VelratoInvoiceEntryDraft, result As VelratoInvoiceEntrySaveResult,
+                                             line As VelratoInvoiceEntryLineDraft, nowValue As DateTime) As Long
         Dim idNumber = InsertInvoiceLine(c, tx, draft, result, line, nowValue)
         ' Needs the id returned by the insert, so it must run after InsertInvoiceLine.
         StampWebCarLineChassis(c, tx, idNumber)

@@ -16,7 +16,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         ''' <summary>
         ''' Starts as an empty list, so callers can add to it or count it without a null check.
         ''' </summary>
-        Public Property Suggestions As List(Of SilaSuggestionOption) = New List(Of SilaSuggestionOption)()
+        Public Property Suggestions As List(Of VelratoSuggestionOption) = New List(Of VelratoSuggestionOption)()
     End Class
 
     Private Class SilaInvoiceItemInfo
@@ -43,7 +43,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
 
     Private Class SilaInvoiceCurrencyResolution
         Public Property ResolvedCurrency As SilaInvoiceCurrencyInfo
-        Public Property Suggestions As List(Of SilaSuggestionOption) = New List(Of SilaSuggestionOption)()
+        Public Property Suggestions As List(Of VelratoSuggestionOption) = New List(Of VelratoSuggestionOption)()
     End Class
 
     Private Class SilaInvoiceApprovalContext
@@ -98,7 +98,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         ''' Has no initializer, so it stays Nothing until assigned; callers must check it before
         ''' iterating, unlike the Suggestions lists.
         ''' </summary>
-        Public StockShares As List(Of SilaStockAccountShare)
+        Public StockShares As List(Of VelratoStockAccountShare)
     End Class
 
     Private Class SilaInvoiceQaidLine
@@ -121,7 +121,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
 
     Friend NotInheritable Class WebInvoiceExpenses
         Public Mode As SilaInvoiceExpenseAllocationMode
-        Public ReadOnly Lines As New List(Of SilaInvoiceExpenseLine)()
+        Public ReadOnly Lines As New List(Of VelratoInvoiceExpenseLine)()
         ''' <summary>
         ''' ReadOnly fixes only the list reference; entries can still be added, and each percent may
         ''' be Nothing.

@@ -123,7 +123,7 @@ Partial Public Module SilaInvoiceEntryService
         ' the session. It only ever cancels a draft owned by this chat.
         If String.Equals(actionName, "invoice_approval_cancel", StringComparison.OrdinalIgnoreCase) Then Return SilaProcessResult.CreateSuccess("تم إلغاء اعتماد الفاتورة.", "", 0, "invoice_approval_cancelled", "", "", "", "application/pdf")
 
-        Dim approvalResult As SilaInvoiceEntrySaveResult = Nothing
+        Dim approvalResult As VelratoInvoiceEntrySaveResult = Nothing
         ' If approval throws, the user sees the exception text. The session is already gone, so
         ' they must send the approval command again.
         Try
@@ -174,7 +174,7 @@ Partial Public Module SilaInvoiceEntryService
         If Not SilaAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pending, errorText) OrElse pending Is Nothing Then Return False
         If Not IsInvoiceDraftPendingType(pending.PendingEntityType) Then Return False
 
-        Dim draft As SilaInvoiceEntryDraft = DeserializeDraft(pending.PendingPlanJson)
+        Dim draft As VelratoInvoiceEntryDraft = DeserializeDraft(pending.PendingPlanJson)
         If draft Is Nothing Then Return False
 
         ' Pending types are trimmed and lowercased before matching, so the Pending* constants must
@@ -200,7 +200,7 @@ Partial Public Module SilaInvoiceEntryService
                 If itemIndex < 0 Then Return False
 
                 If IsDeletePendingItemCommand(userText) Then
-                    Dim deletedItem As SilaInvoiceEntryLineDraft = draft.Items(itemIndex)
+                    Dim deletedItem As VelratoInvoiceEntryLineDraft = draft.Items(itemIndex)
                     draft.Items.RemoveAt(itemIndex)
                     ' Lines are renumbered and the index is cleared so that no later step uses an
                     ' index pointing past the shortened list.
@@ -220,7 +220,7 @@ Partial Public Module SilaInvoiceEntryService
                     Return True
                 End If
 
-                Dim segment As SilaInvoiceEntryLineDraft = ParseItemSegment((userText).Trim(), logContext)
+                Dim segment As VelratoInvoiceEntryLineDraft = ParseItemSegment((userText).Trim(), logContext)
                 ' If the reply yields no item text, the same line is asked again under the same
                 ' pending type, with the action keyboard.
                 If segment Is Nothing OrElse String.IsNullOrWhiteSpace(segment.ItemText) Then
@@ -296,14 +296,14 @@ Partial Public Module SilaInvoiceEntryService
                 ' the text extractor succeeded but produced no lines, and plain text parsing is
                 ' used when the extractor failed.
                 draft.Items.Clear()
-                Dim extraction As SilaInvoiceItemInputExtractionResult = SilaInvoiceItemInputExtractor.Extract(New SilaInvoiceItemInputPayload() With {
+                Dim extraction As VelratoInvoiceItemInputExtractionResult = SilaInvoiceItemInputExtractor.Extract(New VelratoInvoiceItemInputPayload() With {
                     .SourceType = "text",
                     .Text = userText
                 }, logContext)
                 If extraction IsNot Nothing AndAlso extraction.Success Then
                     ApplyExtractedItems(draft, extraction, logContext)
                     If draft.Items.Count = 0 Then
-                        Dim aiItems As List(Of SilaInvoiceExtractedItemLine) = SilaInvoiceItemInputExtractor.TryExtractItemsWithAi(extraction.ExtractedText, logContext)
+                        Dim aiItems As List(Of VelratoInvoiceExtractedItemLine) = SilaInvoiceItemInputExtractor.TryExtractItemsWithAi(extraction.ExtractedText, logContext)
                         If aiItems IsNot Nothing AndAlso aiItems.Count > 0 Then ApplyStructuredItems(draft, aiItems, logContext)
                     End If
                 Else
@@ -329,7 +329,7 @@ Partial Public Module SilaInvoiceEntryService
                 If LooksLikeInvoiceItemsInputText(userText) Then
                     ApplyItemsText(draft, userText, logContext)
                     draft.MissingField = PendingStore
-                    Dim storeOptionsAfterItems As List(Of SilaSuggestionOption) = If(pending.Options, LoadStoreOptions(logContext))
+                    Dim storeOptionsAfterItems As List(Of VelratoSuggestionOption) = If(pending.Options, LoadStoreOptions(logContext))
                     Dim storeSessionAfterItems As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingStore, storeOptionsAfterItems)
                     Dim storeKeyboardAfterItems As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(storeSessionAfterItems.SessionId, PendingStore, storeOptionsAfterItems, logContext)
                     result = SilaProcessResult.CreateNeedUserPick("اختر مخزن الفاتورة:", storeKeyboardAfterItems, storeSessionAfterItems)
@@ -395,9 +395,9 @@ Partial Public Module SilaInvoiceEntryService
         Return False
     End Function
 
-    Private Function BuildDraftFromText(chatId As Long, userText As String, logContext As SilaAiLogContext) As SilaInvoiceEntryDraft
-        Dim draft As SilaInvoiceEntryDraft
-        draft = New SilaInvoiceEntryDraft() With {
+    Private Function BuildDraftFromText(chatId As Long, userText As String, logContext As SilaAiLogContext) As VelratoInvoiceEntryDraft
+        Dim draft As VelratoInvoiceEntryDraft
+        draft = New VelratoInvoiceEntryDraft() With {
             .ChatId = chatId,
             .OriginalText = userText,
             .MainFormType = DetectMainFormType(userText),
@@ -427,7 +427,7 @@ Partial Public Module SilaInvoiceEntryService
     ''' user is therefore asked one thing at a time, in this order: sheet, account, store, items,
     ''' currency, cost center, prices.
     ''' </summary>
-    Private Function ContinueDraft(chatId As Long, draft As SilaInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Function ContinueDraft(chatId As Long, draft As VelratoInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
         Dim sheetResult As SilaProcessResult = EnsureSheetResolved(chatId, draft, logContext)
         If sheetResult IsNot Nothing Then Return sheetResult
 
@@ -498,7 +498,7 @@ Partial Public Module SilaInvoiceEntryService
         Return SilaProcessResult.CreateNeedUserPick(BuildConfirmationMessage(draft, logContext), keyboard, session)
     End Function
 
-    Private Function EnsureSheetResolved(chatId As Long, draft As SilaInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Function EnsureSheetResolved(chatId As Long, draft As VelratoInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
         ' A sheet that is already set is never asked for again.
         If draft.SheetId > 0 Then
             Return Nothing
@@ -515,7 +515,7 @@ Partial Public Module SilaInvoiceEntryService
                 Return SilaProcessResult.CreateFailure("لم أجد دفاتر فواتير متاحة في TblSheet.", "")
             End If
 
-            Dim sheetOptions As List(Of SilaSuggestionOption) = BuildSheetOptions(generalSheets)
+            Dim sheetOptions As List(Of VelratoSuggestionOption) = BuildSheetOptions(generalSheets)
             draft.MissingField = PendingSheet
             Dim sheetSession As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingSheet, sheetOptions)
             Dim sheetKeyboard As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(sheetSession.SessionId, PendingSheet, sheetOptions, logContext)
@@ -540,7 +540,7 @@ Partial Public Module SilaInvoiceEntryService
             Return Nothing
         End If
 
-        Dim options As List(Of SilaSuggestionOption) = BuildSheetOptions(sheets)
+        Dim options As List(Of VelratoSuggestionOption) = BuildSheetOptions(sheets)
         draft.MissingField = PendingSheet
         Dim session As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingSheet, options)
         Dim keyboard As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(session.SessionId, PendingSheet, options, logContext)

@@ -10,7 +10,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
 
 #Region "Session / Picking"
 
-    Private Shared Sub ApplySheet(draft As SilaInvoiceEntryDraft, sheet As SilaInvoiceSheetInfo, logContext As SilaAiLogContext)
+    Private Shared Sub ApplySheet(draft As VelratoInvoiceEntryDraft, sheet As SilaInvoiceSheetInfo, logContext As SilaAiLogContext)
         draft.SheetId = sheet.SheetId
         draft.SheetName = sheet.SheetName
         draft.SheetTblNoName = sheet.TblNoName
@@ -88,7 +88,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
             Return Nothing
         End If
 
-        Dim options As List(Of SilaSuggestionOption) =
+        Dim options As List(Of VelratoSuggestionOption) =
             ConvertOptions(BuildSheetOptions(sheetsTable), PendingApprovalSheet)
 
         draft.SessionId = If(draft.SessionId, "")
@@ -116,7 +116,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
 
     End Sub
     Private Shared Function EnsureAccountResolved(chatId As Long,
-                                                 draft As SilaInvoiceEntryDraft,
+                                                 draft As VelratoInvoiceEntryDraft,
                                                  logContext As SilaAiLogContext) As SilaProcessResult
         ' There are three outcomes. Free text is missing, so the user is asked to type it. One
         ' account resolves and is applied. Or suggestions are offered. MissingField is set before
@@ -146,7 +146,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                 Nothing, s)
         End If
 
-        Dim options As List(Of SilaSuggestionOption) =
+        Dim options As List(Of VelratoSuggestionOption) =
             ConvertOptions(resolution.Suggestions, PendingAccount)
 
         draft.MissingField = PendingAccount
@@ -159,7 +159,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
 
     End Function
 
-    Private Shared Sub ApplyAccount(draft As SilaInvoiceEntryDraft,
+    Private Shared Sub ApplyAccount(draft As VelratoInvoiceEntryDraft,
                                    account As SilaInvoiceAccountInfo,
                                    logContext As SilaAiLogContext)
         draft.AccountId = account.TreeId
@@ -171,14 +171,14 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     End Sub
 
     Private Shared Function EnsureItemsResolved(chatId As Long,
-                                               draft As SilaInvoiceEntryDraft,
+                                               draft As VelratoInvoiceEntryDraft,
                                                logContext As SilaAiLogContext) As SilaProcessResult
 
         ' Lines are checked in order. The first unresolved line stops the loop and returns a pick
         ' request. Lines already resolved in this pass have been applied to the draft before the
         ' session is saved. An empty Items list returns Nothing. Items itself must not be Nothing.
         For i As Integer = 0 To draft.Items.Count - 1
-            Dim line As SilaInvoiceEntryLineDraft = draft.Items(i)
+            Dim line As VelratoInvoiceEntryLineDraft = draft.Items(i)
             If line Is Nothing Then Continue For
 
             ' LineIndex is 1-based and set on every non-null line, including lines already
@@ -206,7 +206,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
             End If
 
             Dim itemResolution As SilaEntityResolutionResult = SilaItemResolver.Resolve(
-                New SilaEntityRef("item") With {.Text = line.ItemText},
+                New VelratoEntityRef("item") With {.Text = line.ItemText},
                 logContext
             )
 
@@ -231,7 +231,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                     Continue For
                 End If
 
-                Dim itemOptions As List(Of SilaSuggestionOption) =
+                Dim itemOptions As List(Of VelratoSuggestionOption) =
                     ConvertOptions(itemResolution.Suggestions, PendingItem)
 
                 draft.MissingField = PendingItem
@@ -261,11 +261,11 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Return Nothing
     End Function
 
-    Private Shared Sub ApplyItem(draft As SilaInvoiceEntryDraft,
+    Private Shared Sub ApplyItem(draft As VelratoInvoiceEntryDraft,
                                  index As Integer,
                                  item As SilaInvoiceItemInfo,
                                  logContext As SilaAiLogContext)
-        Dim line As SilaInvoiceEntryLineDraft = draft.Items(index)
+        Dim line As VelratoInvoiceEntryLineDraft = draft.Items(index)
 
         line.ItemId = item.ItemId
         line.ItemNo = item.ItemNo
@@ -286,7 +286,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         line.ItemCost = item.ItemCost
     End Sub
 
-    Private Shared Sub ApplyItemRenamePreservingValues(draft As SilaInvoiceEntryDraft,
+    Private Shared Sub ApplyItemRenamePreservingValues(draft As VelratoInvoiceEntryDraft,
                                                        index As Integer,
                                                        newItemText As String,
                                                        replacementRawText As String,
@@ -294,7 +294,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         ' An index out of range, or a missing draft or line, leaves everything unchanged.
         If draft Is Nothing OrElse draft.Items Is Nothing OrElse index < 0 OrElse index >= draft.Items.Count Then Return
 
-        Dim line As SilaInvoiceEntryLineDraft = draft.Items(index)
+        Dim line As VelratoInvoiceEntryLineDraft = draft.Items(index)
         If line Is Nothing Then Return
 
         ' Only the first rename stores the original line text. Later renames keep it.
@@ -331,17 +331,17 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
 
 #Region "Item Matching Utilities"
 
-    Private Shared Function TryAutoApplyItemMatch(draft As SilaInvoiceEntryDraft,
+    Private Shared Function TryAutoApplyItemMatch(draft As VelratoInvoiceEntryDraft,
                                                   index As Integer,
-                                                  line As SilaInvoiceEntryLineDraft,
-                                                  suggestions As IEnumerable(Of SilaSuggestionOption),
+                                                  line As VelratoInvoiceEntryLineDraft,
+                                                  suggestions As IEnumerable(Of VelratoSuggestionOption),
                                                   logContext As SilaAiLogContext) As Boolean
         If draft Is Nothing OrElse line Is Nothing OrElse suggestions Is Nothing Then Return False
 
         Dim resolvedItems As New List(Of SilaInvoiceItemInfo)
         ' Suggestions without a positive EntityId are skipped. Loading stops after 10 items that
         ' loaded, so later suggestions never compete.
-        For Each suggestion As SilaSuggestionOption In suggestions
+        For Each suggestion As VelratoSuggestionOption In suggestions
             If suggestion Is Nothing OrElse suggestion.EntityId <= 0 Then Continue For
 
             Dim found As SilaInvoiceItemInfo = LoadItemById(suggestion.EntityId, logContext)
@@ -618,7 +618,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Return previous(m)
     End Function
 
-    Private Shared Function BuildUnresolvedItemMessage(line As SilaInvoiceEntryLineDraft,
+    Private Shared Function BuildUnresolvedItemMessage(line As VelratoInvoiceEntryLineDraft,
                                                        index As Integer,
                                                        hasSuggestions As Boolean,
                                                        Optional logContext As SilaAiLogContext = Nothing) As String
@@ -637,7 +637,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Return msg
     End Function
 
-    Private Shared Function BuildItemLineValuesText(line As SilaInvoiceEntryLineDraft) As String
+    Private Shared Function BuildItemLineValuesText(line As VelratoInvoiceEntryLineDraft) As String
         ' A missing or non-positive quantity is shown as 1, which matches what ApplyItem would
         ' set.
         Dim qty As Decimal = 1D
@@ -664,14 +664,14 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     End Function
 
     Private Shared Function BuildItemResolutionKeyboard(sessionId As String,
-                                                        options As IEnumerable(Of SilaSuggestionOption),
+                                                        options As IEnumerable(Of VelratoSuggestionOption),
                                                         logContext As SilaAiLogContext,
                                                         Optional itemIndex As Integer = -1,
                                                         Optional itemText As String = "") As InlineKeyboardMarkup
         Dim rows As New List(Of InlineKeyboardButton())
 
         If options IsNot Nothing Then
-            For Each option1 As SilaSuggestionOption In options
+            For Each option1 As VelratoSuggestionOption In options
                 If option1 Is Nothing OrElse option1.EntityId <= 0 Then Continue For
 
                 Dim label As String = BuildItemSuggestionLabel(option1)

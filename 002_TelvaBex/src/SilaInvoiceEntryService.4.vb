@@ -4,7 +4,7 @@ Imports System.Text.RegularExpressions
 
 Partial Public NotInheritable Class SilaInvoiceEntryService
 
-    Private Shared Function BuildItemSuggestionLabel(optionItem As SilaSuggestionOption) As String
+    Private Shared Function BuildItemSuggestionLabel(optionItem As VelratoSuggestionOption) As String
         ' Falls back to the entity id when there is no secondary label.
         Dim codeLabel As String = If(optionItem.SecondaryLabel, "").Trim()
         If codeLabel = "" Then codeLabel = optionItem.EntityId.ToString(CultureInfo.InvariantCulture)
@@ -17,7 +17,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         If label.Length > 52 Then label = label.Substring(0, 51).TrimEnd() & "…"
         Return label
     End Function
-    Private Shared Sub NormalizeLineIndexes(draft As SilaInvoiceEntryDraft)
+    Private Shared Sub NormalizeLineIndexes(draft As VelratoInvoiceEntryDraft)
         If draft Is Nothing OrElse draft.Items Is Nothing Then Return
         For i As Integer = 0 To draft.Items.Count - 1
             If draft.Items(i) Is Nothing Then Continue For
@@ -27,7 +27,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Next
     End Sub
 
-    Private Shared Sub EnsureDefaultCurrency(draft As SilaInvoiceEntryDraft, logContext As SilaAiLogContext)
+    Private Shared Sub EnsureDefaultCurrency(draft As VelratoInvoiceEntryDraft, logContext As SilaAiLogContext)
         If draft.CurrID > 0 AndAlso draft.CurrSarf > 0 Then Return
         ' Only blank text or the default alias falls back to the system currency. Any other text
         ' leaves the draft unchanged for EnsureCurrencyResolved to handle.
@@ -50,7 +50,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
             If draft.CurrName = "" Then draft.CurrName = "دينار"
         End If
     End Sub
-    Private Shared Function EnsureCurrencyResolved(chatId As Long, draft As SilaInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function EnsureCurrencyResolved(chatId As Long, draft As VelratoInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
         If draft.CurrID > 0 AndAlso draft.CurrSarf > 0 Then Return Nothing
         Dim resolution As SilaInvoiceCurrencyResolution = ResolveCurrency(draft.CurrencyText, logContext)
         If resolution.ResolvedCurrency IsNot Nothing Then
@@ -59,7 +59,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         End If
 
         If resolution.Suggestions IsNot Nothing AndAlso resolution.Suggestions.Count > 0 Then
-            Dim currencyOptions As List(Of SilaSuggestionOption) = ConvertOptions(resolution.Suggestions, PendingCurrency)
+            Dim currencyOptions As List(Of VelratoSuggestionOption) = ConvertOptions(resolution.Suggestions, PendingCurrency)
             ' MissingField is set before the session is saved so the stored draft records which
             ' field the pick answers.
             draft.MissingField = PendingCurrency
@@ -71,7 +71,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Return SilaProcessResult.CreateFailure("لم أجد العملة المطلوبة. اكتب اسم العملة بشكل أوضح.", "")
     End Function
 
-    Private Shared Sub ApplyCurrency(draft As SilaInvoiceEntryDraft, currency As SilaInvoiceCurrencyInfo)
+    Private Shared Sub ApplyCurrency(draft As VelratoInvoiceEntryDraft, currency As SilaInvoiceCurrencyInfo)
         draft.CurrID = currency.CurrID
         draft.CurrName = currency.CurrName
         ' A non-positive rate is replaced by 1 so the draft passes the CurrSarf > 0 checks and
@@ -79,26 +79,26 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         draft.CurrSarf = If(currency.CurrSarf <= 0D, 1D, currency.CurrSarf)
     End Sub
 
-    Private Shared Function EnsureStoreResolved(chatId As Long, draft As SilaInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function EnsureStoreResolved(chatId As Long, draft As VelratoInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
         If draft.StoreId > 0 Then
             ' A known StoreId is accepted as is. The name is only filled in when empty, and a
             ' failed lookup still lets processing continue.
             If draft.StoreName = "" Then
-                Dim resolvedStore As SilaEntityRef = SilaStoreResolver.LookupById(draft.StoreId, Nothing)
+                Dim resolvedStore As VelratoEntityRef = SilaStoreResolver.LookupById(draft.StoreId, Nothing)
                 If resolvedStore IsNot Nothing Then draft.StoreName = If(resolvedStore.Name, "")
             End If
             Return Nothing
         End If
 
         If Not String.IsNullOrWhiteSpace(draft.StoreText) Then
-            Dim resolution As SilaEntityResolutionResult = SilaStoreResolver.Resolve(New SilaEntityRef("store") With {.Text = draft.StoreText}, logContext)
+            Dim resolution As SilaEntityResolutionResult = SilaStoreResolver.Resolve(New VelratoEntityRef("store") With {.Text = draft.StoreText}, logContext)
             If resolution IsNot Nothing AndAlso resolution.ResolvedEntity IsNot Nothing AndAlso resolution.ResolvedEntity.Id.HasValue Then
                 draft.StoreId = resolution.ResolvedEntity.Id.Value
                 draft.StoreName = If(resolution.ResolvedEntity.Name, "")
                 Return Nothing
             End If
             If resolution IsNot Nothing AndAlso resolution.Suggestions IsNot Nothing AndAlso resolution.Suggestions.Count > 0 Then
-                Dim storeOptions As List(Of SilaSuggestionOption) = ConvertOptions(resolution.Suggestions, PendingStore)
+                Dim storeOptions As List(Of VelratoSuggestionOption) = ConvertOptions(resolution.Suggestions, PendingStore)
                 draft.MissingField = PendingStore
                 Dim storePendingSession As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingStore, storeOptions)
                 Dim storeMarkup As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(storePendingSession.SessionId, PendingStore, storeOptions, logContext)
@@ -109,13 +109,13 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         ' Reached when there is no store text, or the text matched nothing and gave no
         ' suggestions. One store is picked automatically. With none, the default store is used.
         ' With several, the user picks from the full list.
-        Dim stores As List(Of SilaSuggestionOption) = LoadStoreOptions(logContext)
+        Dim stores As List(Of VelratoSuggestionOption) = LoadStoreOptions(logContext)
         If stores.Count = 1 Then
             draft.StoreId = stores(0).EntityId
             draft.StoreName = If(stores(0).Label, "")
             Return Nothing
         ElseIf stores.Count = 0 Then
-            Dim defaultStore As SilaEntityRef = LoadDefaultStore(logContext)
+            Dim defaultStore As VelratoEntityRef = LoadDefaultStore(logContext)
             If defaultStore IsNot Nothing AndAlso defaultStore.Id.HasValue Then
                 draft.StoreId = defaultStore.Id.Value
                 draft.StoreName = If(defaultStore.Name, "")
@@ -130,7 +130,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Return SilaProcessResult.CreateNeedUserPick("اختر مخزن الفاتورة:", markup, pendingSession)
     End Function
 
-    Private Shared Function EnsureCostCenterResolved(chatId As Long, draft As SilaInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function EnsureCostCenterResolved(chatId As Long, draft As VelratoInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
         ' With no text to resolve, the user is asked only when no id is set and a cost centre is
         ' required. The prompt has no options, so the reply is free text.
         If draft.CostCenterId > 0 OrElse String.IsNullOrWhiteSpace(draft.CostCenterText) Then
@@ -142,7 +142,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
             Return Nothing
         End If
 
-        Dim resolution As SilaEntityResolutionResult = SilaCostCenterResolver.Resolve(New SilaEntityRef("cost_center") With {.Text = draft.CostCenterText}, logContext)
+        Dim resolution As SilaEntityResolutionResult = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = draft.CostCenterText}, logContext)
         If resolution IsNot Nothing AndAlso resolution.ResolvedEntity IsNot Nothing AndAlso resolution.ResolvedEntity.Id.HasValue Then
             draft.CostCenterId = resolution.ResolvedEntity.Id.Value
             draft.CostCenterName = If(resolution.ResolvedEntity.Name, "")
@@ -151,7 +151,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         End If
 
         If resolution IsNot Nothing AndAlso resolution.Suggestions IsNot Nothing AndAlso resolution.Suggestions.Count > 0 Then
-            Dim options As List(Of SilaSuggestionOption) = ConvertOptions(resolution.Suggestions, PendingCostCenter)
+            Dim options As List(Of VelratoSuggestionOption) = ConvertOptions(resolution.Suggestions, PendingCostCenter)
             draft.MissingField = PendingCostCenter
             Dim ccS As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingCostCenter, options)
             Dim ccM As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(ccS.SessionId, PendingCostCenter, options, logContext)
@@ -167,10 +167,10 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' keep any price inferred during this pass. MissingItemIndex is the 0-based list position,
     ''' null entries included.
     ''' </summary>
-    Private Shared Function EnsurePricesResolved(chatId As Long, draft As SilaInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function EnsurePricesResolved(chatId As Long, draft As VelratoInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
         ' ── أول صنف يحتاج سعراً ولم يُزوَّد به – نسأل المستخدم ────────
         For i As Integer = 0 To draft.Items.Count - 1
-            Dim line As SilaInvoiceEntryLineDraft = draft.Items(i)
+            Dim line As VelratoInvoiceEntryLineDraft = draft.Items(i)
             If line Is Nothing Then Continue For
             If line.Price.HasValue AndAlso line.Price.Value > 0D Then Continue For
 
@@ -192,7 +192,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
 
     End Function
 
-    Private Shared Function BuildMissingPriceMessage(line As SilaInvoiceEntryLineDraft, itemIndex As Integer) As String
+    Private Shared Function BuildMissingPriceMessage(line As VelratoInvoiceEntryLineDraft, itemIndex As Integer) As String
         Dim itemLabel As String = ""
         If line IsNot Nothing Then
             itemLabel = (If(line.ItemName, "")).Trim()
@@ -203,8 +203,8 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Return "الصنف «" & itemLabel & "» يحتاج سعراً." & Environment.NewLine & "اكتب السعر للمتابعة."
     End Function
 
-    Private Shared Sub ComputeTotals(draft As SilaInvoiceEntryDraft, logContext As SilaAiLogContext)
-        For Each line As SilaInvoiceEntryLineDraft In draft.Items
+    Private Shared Sub ComputeTotals(draft As VelratoInvoiceEntryDraft, logContext As SilaAiLogContext)
+        For Each line As VelratoInvoiceEntryLineDraft In draft.Items
             If line Is Nothing Then Continue For
             Dim price As Decimal = Decimal.Round(line.Price.GetValueOrDefault(), 3)
             ' Non-positive unit factors and quantities become 1 before any product, so totals
@@ -226,7 +226,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Next
     End Sub
 
-    Private Shared Function ValidateDraft(draft As SilaInvoiceEntryDraft, ByRef message As String, logContext As SilaAiLogContext) As Boolean
+    Private Shared Function ValidateDraft(draft As VelratoInvoiceEntryDraft, ByRef message As String, logContext As SilaAiLogContext) As Boolean
         If draft Is Nothing Then
             message = "مسودة الفاتورة غير صالحة."
             Return False
@@ -267,7 +267,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         End If
 
         For i As Integer = 0 To draft.Items.Count - 1
-            Dim line As SilaInvoiceEntryLineDraft = draft.Items(i)
+            Dim line As VelratoInvoiceEntryLineDraft = draft.Items(i)
             If line Is Nothing OrElse line.ItemId <= 0 Then
                 message = "يوجد صنف غير محلول في السطر رقم " & (i + 1).ToString(CultureInfo.InvariantCulture) & "."
                 Return ValidationFailed(message, logContext)
@@ -311,13 +311,13 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Return False
     End Function
 
-    Private Shared Function SaveDraft(draft As SilaInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaInvoiceEntrySaveResult
+    Private Shared Function SaveDraft(draft As VelratoInvoiceEntryDraft, logContext As SilaAiLogContext) As VelratoInvoiceEntrySaveResult
         Dim connectionString As String = SilaSqlExecutor.GetConnectionString()
         If String.IsNullOrWhiteSpace(connectionString) Then
             Throw New Exception("تعذر قراءة اتصال قاعدة البيانات.")
         End If
 
-        Dim result As New SilaInvoiceEntrySaveResult()
+        Dim result As New VelratoInvoiceEntrySaveResult()
         result.CapturedPrintSource = connectionString
         Dim userId As Integer = SafeCurrentUserId()
         SilaUserHistoryService.LogUserContextAppliedToSave("invoice_entry", userId, logContext)
@@ -407,7 +407,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
 
                     ' Lines are written in the same transaction, so one failing line discards the
                     ' whole invoice.
-                    For Each line As SilaInvoiceEntryLineDraft In draft.Items
+                    For Each line As VelratoInvoiceEntryLineDraft In draft.Items
                         InsertInvoiceLine(connection, transaction, draft, result, line, now)
                     Next
 
@@ -427,13 +427,13 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Return result
     End Function
 
-    Private Shared Function ApproveInvoice(draft As SilaInvoiceApprovalDraft, logContext As SilaAiLogContext) As SilaInvoiceEntrySaveResult
+    Private Shared Function ApproveInvoice(draft As SilaInvoiceApprovalDraft, logContext As SilaAiLogContext) As VelratoInvoiceEntrySaveResult
         If draft Is Nothing Then Throw New Exception("مسودة اعتماد الفاتورة غير صالحة.")
 
         Dim connectionString As String = SilaSqlExecutor.GetConnectionString()
         If String.IsNullOrWhiteSpace(connectionString) Then Throw New Exception("تعذر قراءة اتصال قاعدة البيانات.")
 
-        Dim result As New SilaInvoiceEntrySaveResult()
+        Dim result As New VelratoInvoiceEntrySaveResult()
         result.CapturedPrintSource = connectionString
         Dim userId As Integer = SafeCurrentUserId()
         SilaUserHistoryService.LogUserContextAppliedToSave("invoice_approval", userId, logContext)

@@ -62,10 +62,10 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Return result
     End Function
 
-    Private Shared Function BuildSheetOptions(dt As DataTable) As List(Of SilaSuggestionOption)
-        Dim result As New List(Of SilaSuggestionOption)
+    Private Shared Function BuildSheetOptions(dt As DataTable) As List(Of VelratoSuggestionOption)
+        Dim result As New List(Of VelratoSuggestionOption)
         For Each row As DataRow In dt.Rows
-            result.Add(New SilaSuggestionOption With {
+            result.Add(New VelratoSuggestionOption With {
                 .EntityType = PendingSheet,
                 .EntityId = ToInt(row("SheetID")),
                 .Label = Convert.ToString(row("SheetName")).Trim(),
@@ -329,12 +329,12 @@ WHERE " & activeClause & "
         }
     End Function
 
-    Private Shared Function BuildAccountOptions(dt As DataTable) As List(Of SilaSuggestionOption)
-        Dim result As New List(Of SilaSuggestionOption)
+    Private Shared Function BuildAccountOptions(dt As DataTable) As List(Of VelratoSuggestionOption)
+        Dim result As New List(Of VelratoSuggestionOption)
         If dt Is Nothing Then Return result
 
         For Each row As DataRow In dt.Rows
-            result.Add(New SilaSuggestionOption With {
+            result.Add(New VelratoSuggestionOption With {
                 .EntityType = PendingAccount,
                 .EntityId = ToInt(row("TreeID")),
                 .Label = Convert.ToString(row("TreeName")).Trim(),
@@ -410,7 +410,7 @@ WHERE ISNULL(i.Del, 0) <> 1
         }
     End Function
 
-    Private Shared Function InferPrice(draft As SilaInvoiceEntryDraft, line As SilaInvoiceEntryLineDraft, logContext As SilaAiLogContext, ByRef priceSource As String) As Decimal?
+    Private Shared Function InferPrice(draft As VelratoInvoiceEntryDraft, line As VelratoInvoiceEntryLineDraft, logContext As SilaAiLogContext, ByRef priceSource As String) As Decimal?
         priceSource = ""
 
         Dim itemInfo = LoadItemById(line.ItemId, logContext)

@@ -99,7 +99,7 @@ ORDER BY CASE WHEN CurrName=@term THEN 0 ELSE 1 END, CurrName",
 
         ' Zero rows leaves both the resolution and the suggestions empty.
         For Each row As DataRow In dt.Rows
-            res.Suggestions.Add(New SilaSuggestionOption With {
+            res.Suggestions.Add(New VelratoSuggestionOption With {
                 .EntityType = PendingCurrency,
                 .EntityId = ToInt(row.Item("CurrID")),
                 .Label = Convert.ToString(row.Item("CurrName")).Trim(),
@@ -115,7 +115,7 @@ ORDER BY CASE WHEN CurrName=@term THEN 0 ELSE 1 END, CurrName",
     ''' Any failure reading or converting the user's StoreID is swallowed and gives Nothing. A
     ''' StoreID of 0 or less means no default store.
     ''' </summary>
-    Private Shared Function LoadDefaultStore(logContext As SilaAiLogContext) As SilaEntityRef
+    Private Shared Function LoadDefaultStore(logContext As SilaAiLogContext) As VelratoEntityRef
         Try
             If TelvaBexModule.UserDr IsNot Nothing AndAlso TelvaBexModule.UserDr.Table IsNot Nothing AndAlso TelvaBexModule.UserDr.Table.Columns.Contains("StoreID") Then
                 Dim storeId = Convert.ToInt32(TelvaBexModule.UserDr("StoreID"), CultureInfo.InvariantCulture)
@@ -130,13 +130,13 @@ ORDER BY CASE WHEN CurrName=@term THEN 0 ELSE 1 END, CurrName",
         Return Nothing
     End Function
 
-    Private Shared Function LoadStoreOptions(logContext As SilaAiLogContext) As List(Of SilaSuggestionOption)
-        Dim options As New List(Of SilaSuggestionOption)()
+    Private Shared Function LoadStoreOptions(logContext As SilaAiLogContext) As List(Of VelratoSuggestionOption)
+        Dim options As New List(Of VelratoSuggestionOption)()
         ' Only the first 20 stores by id are offered. Stores beyond that cannot be picked from
         ' this list.
         Dim dt = SilaSqlExecutor.ExecuteLookup("SELECT TOP 20 StoreID, StoreName FROM TblStore ORDER BY StoreID", New SqlParameter() {}, logContext)
         For Each row As DataRow In dt.Rows
-            options.Add(New SilaSuggestionOption With {
+            options.Add(New VelratoSuggestionOption With {
                 .EntityType = PendingStore,
                 .EntityId = ToInt(row.Item("StoreID")),
                 .Label = Convert.ToString(row.Item("StoreName")).Trim(),
@@ -157,7 +157,7 @@ ORDER BY CASE WHEN CurrName=@term THEN 0 ELSE 1 END, CurrName",
             cmd.Parameters.Add(New SqlParameter("@fatora_id", SqlDbType.BigInt) With {.Value = fatoraId})
             cmd.Parameters.Add(New SqlParameter("@document_type", SqlDbType.BigInt) With {.Value = documentType})
             Dim lastDocNo = Convert.ToString(cmd.ExecuteScalar(), CultureInfo.InvariantCulture).Trim()
-            Return SilaDocumentNumbering.NextOrClassic(con, tx, documentType, GetNextSerialLocal(lastDocNo), Nothing)
+            Return VelratoDocumentNumbering.NextOrClassic(con, tx, documentType, GetNextSerialLocal(lastDocNo), Nothing)
         End Using
     End Function
 

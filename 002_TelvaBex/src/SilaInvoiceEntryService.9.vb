@@ -9,7 +9,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
 #End Region
 
 #Region "Codec Helper"
-    Private Shared Function BuildConfirmationMessage(draft As SilaInvoiceEntryDraft,
+    Private Shared Function BuildConfirmationMessage(draft As VelratoInvoiceEntryDraft,
                                                      logContext As SilaAiLogContext) As String
         Dim builder As New StringBuilder()
         builder.AppendLine("سيتم إنشاء " & MainFormTypeName(draft.MainFormType))
@@ -40,7 +40,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         builder.AppendLine("الأصناف:")
         Dim lineIndex As Integer = 0
         For i As Integer = 0 To draft.Items.Count - 1
-            Dim line As SilaInvoiceEntryLineDraft = draft.Items(i)
+            Dim line As VelratoInvoiceEntryLineDraft = draft.Items(i)
             ' Null lines are skipped and numbering uses lineIndex, so the displayed numbers stay
             ' consecutive even when the list has gaps.
             If line Is Nothing Then Continue For
@@ -116,9 +116,9 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     End Function
 
     Private Shared Function SaveDraftSession(chatId As Long,
-                                             draft As SilaInvoiceEntryDraft,
+                                             draft As VelratoInvoiceEntryDraft,
                                              pendingEntityType As String,
-                                             options As List(Of SilaSuggestionOption)) As SilaPendingPlanSession
+                                             options As List(Of VelratoSuggestionOption)) As SilaPendingPlanSession
         ' An existing SessionId is kept, so buttons already sent still carry a valid id. A new id
         ' is the first 12 of the 32 hex digits of a GUID in "N" format. It is set before
         ' serialisation so the stored JSON carries it.
@@ -136,7 +136,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
             .ExpiresAt = DateTime.Now.AddMinutes(15)
         }
         ' A null options list is stored as an empty list, so later readers never see Nothing here.
-        session.Options = If(options, New List(Of SilaSuggestionOption)())
+        session.Options = If(options, New List(Of VelratoSuggestionOption)())
         SilaAiSessionStore.SavePendingPlan(session)
         Return session
     End Function
@@ -144,7 +144,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     Private Shared Function SaveApprovalSession(chatId As Long,
                                                 draft As SilaInvoiceApprovalDraft,
                                                 pendingEntityType As String,
-                                                options As List(Of SilaSuggestionOption)) As SilaPendingPlanSession
+                                                options As List(Of VelratoSuggestionOption)) As SilaPendingPlanSession
         ' Same id rule as for entry drafts: keep an existing id, otherwise generate 12 hex
         ' characters before serialising.
         If draft.SessionId = "" Then
@@ -160,7 +160,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
             .CreatedAt = DateTime.Now,
             .ExpiresAt = DateTime.Now.AddMinutes(15)
         }
-        session.Options = If(options, New List(Of SilaSuggestionOption)())
+        session.Options = If(options, New List(Of VelratoSuggestionOption)())
         SilaAiSessionStore.SavePendingPlan(session)
         Return session
     End Function
@@ -169,9 +169,9 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' Malformed JSON yields Nothing instead of an exception. Callers must treat Nothing as an
     ''' unreadable or missing draft.
     ''' </summary>
-    Private Shared Function DeserializeDraft(json As String) As SilaInvoiceEntryDraft
+    Private Shared Function DeserializeDraft(json As String) As VelratoInvoiceEntryDraft
         Try
-            Return Newtonsoft.Json.JsonConvert.DeserializeObject(Of SilaInvoiceEntryDraft)(If(json, ""))
+            Return Newtonsoft.Json.JsonConvert.DeserializeObject(Of VelratoInvoiceEntryDraft)(If(json, ""))
         Catch
             Return Nothing
         End Try
@@ -185,15 +185,15 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         End Try
     End Function
 
-    Private Shared Function ConvertOptions(options As IEnumerable(Of SilaSuggestionOption),
-                                           entityType As String) As List(Of SilaSuggestionOption)
-        Dim result As New List(Of SilaSuggestionOption)()
+    Private Shared Function ConvertOptions(options As IEnumerable(Of VelratoSuggestionOption),
+                                           entityType As String) As List(Of VelratoSuggestionOption)
+        Dim result As New List(Of VelratoSuggestionOption)()
         If options Is Nothing Then Return result
 
-        For Each item As SilaSuggestionOption In options
+        For Each item As VelratoSuggestionOption In options
             If item Is Nothing Then Continue For
 
-            result.Add(New SilaSuggestionOption() With {
+            result.Add(New VelratoSuggestionOption() With {
                 .EntityType = entityType,
                 .EntityId = item.EntityId,
                 .Label = item.Label,
@@ -446,11 +446,11 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                mainFormType = 17
     End Function
 
-    Private Shared Sub ParseInvoiceTemplateFields(draft As SilaInvoiceEntryDraft, text As String, logContext As SilaAiLogContext)
+    Private Shared Sub ParseInvoiceTemplateFields(draft As VelratoInvoiceEntryDraft, text As String, logContext As SilaAiLogContext)
         ' Does nothing for a null draft or blank text. A null Items list is created here so the
         ' loop can append to it.
         If draft Is Nothing OrElse String.IsNullOrWhiteSpace(text) Then Return
-        If draft.Items Is Nothing Then draft.Items = New List(Of SilaInvoiceEntryLineDraft)()
+        If draft.Items Is Nothing Then draft.Items = New List(Of VelratoInvoiceEntryLineDraft)()
         ' CRLF and lone CR are folded into LF before splitting, and "\n+" collapses blank lines,
         ' so every remaining entry holds text or whitespace. Digits are passed through
         ' NormalizeDigits once here, before any numeric parsing.
@@ -458,7 +458,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         Dim inItemsSection As Boolean = False
         ' Starts from the draft's last existing item, so a quantity, price or note line in a later
         ' message attaches to that item even before any new item line appears.
-        Dim currentLine As SilaInvoiceEntryLineDraft = If(draft.Items.Count > 0, draft.Items(draft.Items.Count - 1), Nothing)
+        Dim currentLine As VelratoInvoiceEntryLineDraft = If(draft.Items.Count > 0, draft.Items(draft.Items.Count - 1), Nothing)
 
         For Each rawLine As String In lines
             Dim line As String = If(rawLine, "").Trim()

@@ -100,7 +100,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                 If missingPriceIndex < 0 OrElse missingPriceIndex >= draft.Items.Count Then
                     missingPriceIndex = FindFirstMissingOrZeroPriceIndex(draft)
                 End If
-                Dim missingPriceItem As SilaInvoiceEntryLineDraft = Nothing
+                Dim missingPriceItem As VelratoInvoiceEntryLineDraft = Nothing
                 ' missingPriceItem stays Nothing when no line qualifies, and the message builder
                 ' then receives Nothing together with the index.
                 If missingPriceIndex >= 0 AndAlso missingPriceIndex < draft.Items.Count Then missingPriceItem = draft.Items(missingPriceIndex)
@@ -314,7 +314,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                 draft.MissingItemIndex = itemIndex
                 ' A session without options becomes an empty list. With suggestions the user picks
                 ' from them; without any, the keyboard offers the create and rename actions.
-                Dim itemOptions = If(pending.Options, New List(Of SilaSuggestionOption)())
+                Dim itemOptions = If(pending.Options, New List(Of VelratoSuggestionOption)())
                 Dim itemSession = SaveDraftSession(chatId, draft, PendingItem, itemOptions)
                 Dim itemKeyboard = If(itemOptions.Count > 0,
                                       BuildItemResolutionKeyboard(itemSession.SessionId, itemOptions, logContext, itemIndex, line.ItemText),
@@ -358,7 +358,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' unit, and only then confirms. Each stop re-parks the draft under its own pending type for
     ''' this line.
     ''' </summary>
-    Private Shared Function StartItemCreateConfirmation(chatId As Long, draft As SilaInvoiceEntryDraft, itemIndex As Integer, logContext As SilaAiLogContext, Optional originalOptions As List(Of SilaSuggestionOption) = Nothing) As SilaProcessResult
+    Private Shared Function StartItemCreateConfirmation(chatId As Long, draft As VelratoInvoiceEntryDraft, itemIndex As Integer, logContext As SilaAiLogContext, Optional originalOptions As List(Of VelratoSuggestionOption) = Nothing) As SilaProcessResult
         If draft Is Nothing OrElse draft.Items Is Nothing Then Return SilaProcessResult.CreateFailure("مسودة الفاتورة غير صالحة.", "")
         If itemIndex < 0 OrElse itemIndex >= draft.Items.Count Then Return SilaProcessResult.CreateFailure("لا يوجد صنف جاهز لإنشاء بطاقة جديدة.", "")
 
@@ -436,7 +436,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' Builds the item card from the invoice line. An unnamed unit falls back to the default unit,
     ''' and a Nothing draft gives form type 0.
     ''' </summary>
-    Private Shared Function BuildNewItemDraftFromLine(draft As SilaInvoiceEntryDraft, line As SilaInvoiceEntryLineDraft, logContext As SilaAiLogContext) As SilaItemEntryDraft
+    Private Shared Function BuildNewItemDraftFromLine(draft As VelratoInvoiceEntryDraft, line As VelratoInvoiceEntryLineDraft, logContext As SilaAiLogContext) As SilaItemEntryDraft
         Dim unitName = (If(line.PendingNewItemUnitName, "")).Trim()
         If unitName = "" Then unitName = SilaItemEntryService.ResolveDefaultUnitName(logContext)
         Dim itemDraft = SilaItemEntryService.BuildDraft(line.ItemText, unitName, line.Price, If(draft Is Nothing, 0, draft.MainFormType), line.Note)

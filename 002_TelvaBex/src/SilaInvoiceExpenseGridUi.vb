@@ -21,12 +21,12 @@ Public Class SilaInvoiceExpenseGridUi
     Private ReadOnly _template As Boolean
     Private ReadOnly _grid As New GridControl()
     Private ReadOnly _view As New GridView()
-    Private ReadOnly _rows As New BindingList(Of SilaInvoiceExpenseLine)()
+    Private ReadOnly _rows As New BindingList(Of VelratoInvoiceExpenseLine)()
     Private ReadOnly _minimumWidths As New Dictionary(Of String, Integer)(StringComparer.Ordinal)
-    Private ReadOnly _addButton As New SilaInvoiceExpenseCommand("Add")
-    Private ReadOnly _removeButton As New SilaInvoiceExpenseCommand("Delete")
-    Private ReadOnly _moveUpButton As New SilaInvoiceExpenseCommand("MoveUp")
-    Private ReadOnly _moveDownButton As New SilaInvoiceExpenseCommand("MoveDown")
+    Private ReadOnly _addButton As New VelratoInvoiceExpenseCommand("Add")
+    Private ReadOnly _removeButton As New VelratoInvoiceExpenseCommand("Delete")
+    Private ReadOnly _moveUpButton As New VelratoInvoiceExpenseCommand("MoveUp")
+    Private ReadOnly _moveDownButton As New VelratoInvoiceExpenseCommand("MoveDown")
     Private ReadOnly _showCommands As Boolean
     Private _binding As Boolean
     Private _handlingKey As Boolean
@@ -126,7 +126,7 @@ Public Class SilaInvoiceExpenseGridUi
         AddHandler _grid.HandleCreated, AddressOf ExpenseGridVisibilityChanged
         AddHandler _fitTimer.Tick, AddressOf DeferredExpenseGridFit
         AddHandler _grid.MouseDown, AddressOf ExpenseGridMouseDown
-        AddHandler SilaScreenLayoutService.LayoutRestored, AddressOf ExpenseLayoutRestored
+        AddHandler VelratoScreenLayoutService.LayoutRestored, AddressOf ExpenseLayoutRestored
         _grid.DataSource = _rows
         Controls.Add(_grid)
         If showCommands Then
@@ -188,7 +188,7 @@ Public Class SilaInvoiceExpenseGridUi
         End Try
     End Sub
 
-    Private Shared Function IsExpenseRow(line As SilaInvoiceExpenseLine) As Boolean
+    Private Shared Function IsExpenseRow(line As VelratoInvoiceExpenseLine) As Boolean
         ' A line counts only if it has an ID, an account, a non-zero amount or a note. A row
         ' holding only the default currency and rate is dropped on commit and ignored by
         ' HasExpenseRows.
@@ -266,7 +266,7 @@ Public Class SilaInvoiceExpenseGridUi
             RemoveHandler _fitTimer.Tick, AddressOf DeferredExpenseGridFit
             _fitTimer.Dispose()
             ' The shared event would otherwise keep a reference to this disposed panel.
-            RemoveHandler SilaScreenLayoutService.LayoutRestored, AddressOf ExpenseLayoutRestored
+            RemoveHandler VelratoScreenLayoutService.LayoutRestored, AddressOf ExpenseLayoutRestored
             RemoveHandler _grid.Resize, AddressOf ExpenseGridResized
             RemoveHandler _view.Layout, AddressOf ExpenseGridResized
             RemoveHandler _view.RowCountChanged, AddressOf ExpenseGridRowCountChanged
@@ -296,7 +296,7 @@ Public Class SilaInvoiceExpenseGridUi
         _view.OptionsView.NewItemRowPosition = If(allowed AndAlso Not _showCommands, NewItemRowPosition.Bottom, NewItemRowPosition.None)
     End Sub
 
-    Public Sub BindLines(lines As IEnumerable(Of SilaInvoiceExpenseLine))
+    Public Sub BindLines(lines As IEnumerable(Of VelratoInvoiceExpenseLine))
         _binding = True
         Try
             ' List notifications are off during the bulk load and are sent once by ResetBindings.
@@ -337,7 +337,7 @@ Public Class SilaInvoiceExpenseGridUi
         End Try
     End Sub
 
-    Public Function CommitLines() As List(Of SilaInvoiceExpenseLine)
+    Public Function CommitLines() As List(Of VelratoInvoiceExpenseLine)
         If Not _committing Then
             _committing = True
             Try
@@ -352,7 +352,7 @@ Public Class SilaInvoiceExpenseGridUi
                 _committing = False
             End Try
         End If
-        Dim result As New List(Of SilaInvoiceExpenseLine)()
+        Dim result As New List(Of VelratoInvoiceExpenseLine)()
         For index = 0 To _rows.Count - 1
             ' Clones are returned, so callers cannot change the rows bound to the grid.
             Dim row = CloneLine(_rows(index))
@@ -366,8 +366,8 @@ Public Class SilaInvoiceExpenseGridUi
         Return result
     End Function
 
-    Public Shared Function CloneLine(line As SilaInvoiceExpenseLine) As SilaInvoiceExpenseLine
-        Return New SilaInvoiceExpenseLine() With {
+    Public Shared Function CloneLine(line As VelratoInvoiceExpenseLine) As VelratoInvoiceExpenseLine
+        Return New VelratoInvoiceExpenseLine() With {
             .ExpenseID = line.ExpenseID, .FatoraID = line.FatoraID, .DocumentType = line.DocumentType, .TreeID = line.TreeID,
             .TreeName = line.TreeName, .TreeParentName = line.TreeParentName, .CurrID = line.CurrID, .CurrName = line.CurrName,
             .CurrSarf = line.CurrSarf, .CurrCredit = line.CurrCredit, .Note = line.Note, .SortOrder = line.SortOrder,
@@ -458,7 +458,7 @@ Public Class SilaInvoiceExpenseGridUi
     Private Sub AddExpense(sender As Object, e As EventArgs)
         If Not EnsureMutationAllowed() Then Return
         ' This SortOrder is provisional; CommitLines reassigns it from the final list position.
-        Dim line As New SilaInvoiceExpenseLine() With {.CurrCredit = 0D, .CurrSarf = 1D, .Note = "", .SortOrder = _rows.Count}
+        Dim line As New VelratoInvoiceExpenseLine() With {.CurrCredit = 0D, .CurrSarf = 1D, .Note = "", .SortOrder = _rows.Count}
         _rows.Add(line)
         _view.FocusedRowHandle = _view.GetRowHandle(_rows.Count - 1)
         _view.FocusedColumn = _view.Columns("TreeName")
@@ -476,7 +476,7 @@ Public Class SilaInvoiceExpenseGridUi
 
     Private Sub RemoveExpense(sender As Object, e As EventArgs)
         If Not EnsureMutationAllowed() Then Return
-        Dim line = TryCast(_view.GetFocusedRow(), SilaInvoiceExpenseLine)
+        Dim line = TryCast(_view.GetFocusedRow(), VelratoInvoiceExpenseLine)
         If line Is Nothing Then Return
         If XtraMessageBox.Show(FindForm(), "هل تريد حذف بند المصروف؟", "حذف بند", MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Return
         _rows.Remove(line)
@@ -486,7 +486,7 @@ Public Class SilaInvoiceExpenseGridUi
 
     Private Sub MoveExpense(direction As Integer)
         If Not EnsureMutationAllowed() Then Return
-        Dim line = TryCast(_view.GetFocusedRow(), SilaInvoiceExpenseLine)
+        Dim line = TryCast(_view.GetFocusedRow(), VelratoInvoiceExpenseLine)
         If line Is Nothing Then Return
         Dim oldIndex = _rows.IndexOf(line)
         Dim newIndex = oldIndex + direction
@@ -512,7 +512,7 @@ Public Class SilaInvoiceExpenseGridUi
         ' being reported as user edits.
         _binding = True
         Try
-            Dim line = TryCast(_view.GetRow(e.RowHandle), SilaInvoiceExpenseLine)
+            Dim line = TryCast(_view.GetRow(e.RowHandle), VelratoInvoiceExpenseLine)
             If line Is Nothing Then Return
             line.CurrCredit = 0D
             line.CurrSarf = 1D
@@ -562,7 +562,7 @@ Public Class SilaInvoiceExpenseGridUi
             End If
             If _view.ActiveEditor IsNot Nothing AndAlso Not _view.PostEditor() Then Return
             _view.UpdateCurrentRow()
-            Dim line = TryCast(_view.GetFocusedRow(), SilaInvoiceExpenseLine)
+            Dim line = TryCast(_view.GetFocusedRow(), VelratoInvoiceExpenseLine)
             If line Is Nothing Then Return
             ' Up or Down on a lookup cell, or Enter on a lookup cell that has no value yet, opens
             ' the picker instead of moving to the next cell.
@@ -631,7 +631,7 @@ Public Class SilaInvoiceExpenseGridUi
 
     Private Sub PickAccount(sender As Object, e As EventArgs)
         If Not EnsureMutationAllowed() Then Return
-        Dim line = TryCast(_view.GetFocusedRow(), SilaInvoiceExpenseLine)
+        Dim line = TryCast(_view.GetFocusedRow(), VelratoInvoiceExpenseLine)
         If line Is Nothing Then Return
         Using dialog As New FrmSearchTree()
             dialog.PrepareForDialog(Nothing)
@@ -662,7 +662,7 @@ Public Class SilaInvoiceExpenseGridUi
 
     Private Sub PickCurrency(sender As Object, e As EventArgs)
         If Not EnsureMutationAllowed() Then Return
-        Dim line = TryCast(_view.GetFocusedRow(), SilaInvoiceExpenseLine)
+        Dim line = TryCast(_view.GetFocusedRow(), VelratoInvoiceExpenseLine)
         If line Is Nothing Then Return
         Using dialog As New FrmSearch()
             dialog.Query = "SELECT CurrID AS i,CurrID AS no,CurrName AS name FROM dbo.TblCurrency WHERE ISNULL(Del,0)<>1"
@@ -676,7 +676,7 @@ Public Class SilaInvoiceExpenseGridUi
         RaiseEvent ExpensesChanged(Me, EventArgs.Empty)
     End Sub
 
-    Private Sub SetCurrency(line As SilaInvoiceExpenseLine, currencyId As Long)
+    Private Sub SetCurrency(line As VelratoInvoiceExpenseLine, currencyId As Long)
         Dim table = SilaReadOnlyDataLoader.ExecuteDataTableWithConnection("SELECT CurrName,CurrSarf FROM dbo.TblCurrency WHERE ISNULL(Del,0)<>1 AND CurrID=" & CStr(currencyId), 30, _connectionString, Nothing)
         If table.Rows.Count <> 1 Then Throw New InvalidOperationException("العملة المختارة غير موجودة.")
         Dim rate = If(table.Rows(0).IsNull("CurrSarf"), 0D, Convert.ToDecimal(table.Rows(0)("CurrSarf")))

@@ -76,7 +76,7 @@ Friend NotInheritable Class SilaInvoiceLineOrderService
         sheet As Long,
         formType As Integer,
         expectedStamp As String,
-        selectedIds As IList(Of Long)) As SilaInvoiceLineOrderResult
+        selectedIds As IList(Of Long)) As VelratoInvoiceLineOrderResult
         Return SaveCore(
             connectionString, invoice, sheet, formType, expectedStamp, selectedIds, Nothing)
     End Function
@@ -88,13 +88,13 @@ Friend NotInheritable Class SilaInvoiceLineOrderService
         formType As Integer,
         expectedStamp As String,
         selectedIds As IList(Of Long),
-        expectedNativeSnapshot As String) As SilaInvoiceLineOrderResult
+        expectedNativeSnapshot As String) As VelratoInvoiceLineOrderResult
         ' The native witness path is accepted only for form type 14 with a 64-character snapshot.
         ' Anything else is reported as stale, not invalid.
         If formType <> 14 _
             OrElse String.IsNullOrWhiteSpace(expectedNativeSnapshot) _
             OrElse expectedNativeSnapshot.Length <> 64 Then
-            Return New SilaInvoiceLineOrderResult With {.ErrorCode = "LINE_ORDER_STALE"}
+            Return New VelratoInvoiceLineOrderResult With {.ErrorCode = "LINE_ORDER_STALE"}
         End If
         Return SaveCore(
             connectionString, invoice, sheet, formType, expectedStamp, selectedIds, expectedNativeSnapshot)
@@ -107,10 +107,10 @@ Friend NotInheritable Class SilaInvoiceLineOrderService
         formType As Integer,
         expectedStamp As String,
         selectedIds As IList(Of Long),
-        expectedNativeSnapshot As String) As SilaInvoiceLineOrderResult
+        expectedNativeSnapshot As String) As VelratoInvoiceLineOrderResult
         ' This one result object is returned for every failure, with ErrorCode overwritten as
         ' needed.
-        Dim failure As New SilaInvoiceLineOrderResult With {.ErrorCode = "LINE_ORDER_INVALID"}
+        Dim failure As New VelratoInvoiceLineOrderResult With {.ErrorCode = "LINE_ORDER_INVALID"}
         If invoice <= 0 OrElse sheet <= 0 OrElse
            String.IsNullOrWhiteSpace(expectedStamp) OrElse
            selectedIds Is Nothing OrElse selectedIds.Count = 0 Then
@@ -251,7 +251,7 @@ Friend NotInheritable Class SilaInvoiceLineOrderService
                     ' have applied.
                     committed = True
                     transaction.Commit()
-                    Return New SilaInvoiceLineOrderResult With {
+                    Return New VelratoInvoiceLineOrderResult With {
                         .Saved = True,
                         .ErrorCode = "",
                         .OpeningStamp = openingStamp,

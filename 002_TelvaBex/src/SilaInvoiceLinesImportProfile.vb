@@ -8,7 +8,7 @@ Public NotInheritable Class SilaInvoiceLinesImportProfile
     Inherits SilaImportProfile
 
     Private ReadOnly _settings As SilaInvoiceImportSettings
-    Private ReadOnly _columns As List(Of SilaImportColumnDefinition)
+    Private ReadOnly _columns As List(Of VelratoImportColumnDefinition)
 
     Sub New(settings As SilaInvoiceImportSettings)
         If settings Is Nothing Then
@@ -17,28 +17,28 @@ Public NotInheritable Class SilaInvoiceLinesImportProfile
 
         _settings = settings
 
-        _columns = New List(Of SilaImportColumnDefinition)
-        _columns.Add(New SilaImportColumnDefinition("ItemCode", "كود الصنف", SilaImportColumnType.Text, False,
+        _columns = New List(Of VelratoImportColumnDefinition)
+        _columns.Add(New VelratoImportColumnDefinition("ItemCode", "كود الصنف", SilaImportColumnType.Text, False,
             "رمز الصنف", "Item Code"))
-        _columns.Add(New SilaImportColumnDefinition("ItemID", "رقم الصنف", SilaImportColumnType.Integer, False,
+        _columns.Add(New VelratoImportColumnDefinition("ItemID", "رقم الصنف", SilaImportColumnType.Integer, False,
             "ItemID") With {.Width = 90})
-        _columns.Add(New SilaImportColumnDefinition("ItemBarcode", "الباركود", SilaImportColumnType.Text, False,
+        _columns.Add(New VelratoImportColumnDefinition("ItemBarcode", "الباركود", SilaImportColumnType.Text, False,
             "رقم الباركود", "باركود", "Barcode"))
-        _columns.Add(New SilaImportColumnDefinition("ItemName", "اسم الصنف", SilaImportColumnType.Text, False,
+        _columns.Add(New VelratoImportColumnDefinition("ItemName", "اسم الصنف", SilaImportColumnType.Text, False,
             "اسم المادة", "الصنف", "Item Name", "البيان") With {.Width = 220, .FirstLineOnly = True})
-        _columns.Add(New SilaImportColumnDefinition("UnitName", "الوحدة", SilaImportColumnType.Text, False,
+        _columns.Add(New VelratoImportColumnDefinition("UnitName", "الوحدة", SilaImportColumnType.Text, False,
             "اسم الوحدة", "DefultUnity", "Unit"))
-        _columns.Add(New SilaImportColumnDefinition("CategoryPath", "الفئة", SilaImportColumnType.Text, False,
+        _columns.Add(New VelratoImportColumnDefinition("CategoryPath", "الفئة", SilaImportColumnType.Text, False,
             "مسار الفئة", "المسار الكامل للفئة", "اسم الفئة",
             "Category", "Category Path", "Category Name", "CategoryName") With {.Width = 180})
-        _columns.Add(New SilaImportColumnDefinition("Kmia", "الكمية", SilaImportColumnType.Decimal, True,
+        _columns.Add(New VelratoImportColumnDefinition("Kmia", "الكمية", SilaImportColumnType.Decimal, True,
             "العدد", "Qty", "Quantity", "FatoraKmia") With {.SummarySum = True})
-        _columns.Add(New SilaImportColumnDefinition("Sar", "السعر", SilaImportColumnType.Decimal, False,
+        _columns.Add(New VelratoImportColumnDefinition("Sar", "السعر", SilaImportColumnType.Decimal, False,
             "سعر الوحدة", "Price", "CurrSar", "سعر"))
-        _columns.Add(New SilaImportColumnDefinition("SlahiaDate", "تاريخ الصلاحية", SilaImportColumnType.Date, False,
+        _columns.Add(New VelratoImportColumnDefinition("SlahiaDate", "تاريخ الصلاحية", SilaImportColumnType.Date, False,
             "الصلاحية", "Expiry"))
         ' الأرقام التسلسلية: عدة أرقام في الخلية الواحدة.
-        _columns.Add(New SilaImportColumnDefinition("SerialNumbers", "الأرقام التسلسلية", SilaImportColumnType.Text, False,
+        _columns.Add(New VelratoImportColumnDefinition("SerialNumbers", "الأرقام التسلسلية", SilaImportColumnType.Text, False,
             "الرقم التسلسلي", "أرقام تسلسلية", "Serial Numbers", "Serial No", "SN") With {.Width = 200})
 
         ' أعمدة بيانات الصنف لإنشاء الأصناف الجديدة.
@@ -46,8 +46,8 @@ Public NotInheritable Class SilaInvoiceLinesImportProfile
         _columns.AddRange(SilaImportNewItemSupport.ItemDataColumns("بيانات الصنف", primaryFieldNames))
 
         ' أعمدة تُتجاهل عند الاستيراد: الإجمالي والترقيم.
-        _columns.Add(SilaImportColumnDefinition.IgnoredColumn("Sum", "الإجمالي", "المجموع", "القيمة"))
-        _columns.Add(SilaImportColumnDefinition.IgnoredColumn("RowSerial", "ت.م", "م", "#", "Seq"))
+        _columns.Add(VelratoImportColumnDefinition.IgnoredColumn("Sum", "الإجمالي", "المجموع", "القيمة"))
+        _columns.Add(VelratoImportColumnDefinition.IgnoredColumn("RowSerial", "ت.م", "م", "#", "Seq"))
     End Sub
 
     Public Overrides ReadOnly Property Key As String
@@ -62,7 +62,7 @@ Public NotInheritable Class SilaInvoiceLinesImportProfile
         End Get
     End Property
 
-    Public Overrides ReadOnly Property Columns As IList(Of SilaImportColumnDefinition)
+    Public Overrides ReadOnly Property Columns As IList(Of VelratoImportColumnDefinition)
         Get
             Return _columns
         End Get
@@ -86,7 +86,7 @@ Public NotInheritable Class SilaInvoiceLinesImportProfile
         Return row.GetDecimal("Kmia", 0D) <= 0D
     End Function
 
-    Public Overrides Sub ValidateRow(row As SilaImportRow, context As SilaImportHostContext)
+    Public Overrides Sub ValidateRow(row As SilaImportRow, context As VelratoImportHostContext)
         ' Base validation runs first so that parse errors on Kmia are already in CellErrors when
         ' the warning below is decided.
         MyBase.ValidateRow(row, context)
@@ -122,7 +122,7 @@ Public NotInheritable Class SilaInvoiceLinesImportProfile
         End If
     End Sub
 
-    Public Overrides Function ResolveLookups(rows As IList(Of SilaImportRow), context As SilaImportHostContext) _
+    Public Overrides Function ResolveLookups(rows As IList(Of SilaImportRow), context As VelratoImportHostContext) _
         As SilaImportLookupPreview
 
         Dim preview = New SilaImportLookupPreview()
@@ -328,7 +328,7 @@ Public NotInheritable Class SilaInvoiceLinesImportProfile
 
     ' مطابقة الأرقام التسلسلية المُلصقة مع كمية الصفّ وأرقام الفاتورة.
     Private Sub ValidateSerialNumbers(rows As IList(Of SilaImportRow), connection As SqlConnection, _
-        context As SilaImportHostContext, items As Dictionary(Of Long, SilaImportItemInfo), _
+        context As VelratoImportHostContext, items As Dictionary(Of Long, SilaImportItemInfo), _
         unitFactors As Dictionary(Of Guid, Decimal))
 
         ' Runs last so that rows which picked up errors in earlier checks, such as stock, are

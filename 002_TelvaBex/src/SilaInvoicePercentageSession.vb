@@ -192,7 +192,7 @@ Friend NotInheritable Class SilaInvoicePercentageSession
         ' refused rather than guessed.
         If permissions.Rows.Count <> 1 OrElse definition Is Nothing Then Throw New UnauthorizedAccessException("تعذر التحقق من صلاحية تعديل المستند الحالية.")
         ' A null StoreID is passed as 0.
-        Dim context As New SilaPermissionContext With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = Convert.ToInt64(header("SaveUser")), .SheetID = Sheet, .StoreID = If(header.IsNull("StoreID"), 0L, Convert.ToInt64(header("StoreID")))}
+        Dim context As New VelratoPermissionContext With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = Convert.ToInt64(header("SaveUser")), .SheetID = Sheet, .StoreID = If(header.IsNull("StoreID"), 0L, Convert.ToInt64(header("StoreID")))}
         If Not SilaPermissionEvaluator.EvaluateForUser(_authority.Actor, permissions.Rows(0), permissionKey, context, False).ExecuteAllowed Then Throw New UnauthorizedAccessException("لا تملك صلاحية تعديل هذا المستند الآن.")
     End Sub
 

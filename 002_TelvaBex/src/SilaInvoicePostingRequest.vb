@@ -19,11 +19,11 @@ Public NotInheritable Class SilaInvoicePostingRequest
     ''' starts empty, while the collection properties below stay Nothing until set.
     ''' </summary>
     Public Property HeaderValues As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
-    Public Property Expenses As IEnumerable(Of SilaInvoiceExpenseLine)
-    Public Property ExpectedExpenses As IEnumerable(Of SilaInvoiceExpenseLine)
+    Public Property Expenses As IEnumerable(Of VelratoInvoiceExpenseLine)
+    Public Property ExpectedExpenses As IEnumerable(Of VelratoInvoiceExpenseLine)
     Public Property AllocationMode As SilaInvoiceExpenseAllocationMode
     Public Property AllocationPercentages As IDictionary(Of Long, Decimal)
-    Public Property AllocationInputs As IDictionary(Of Long, SilaInvoiceExpenseAllocationInput)
+    Public Property AllocationInputs As IDictionary(Of Long, VelratoInvoiceExpenseAllocationInput)
     Public Property OutputItemID As Long
     Public Property OutputUnitID As Long
     Public Property OutputUnitFactor As Decimal

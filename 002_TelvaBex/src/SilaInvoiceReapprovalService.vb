@@ -260,7 +260,7 @@ Public NotInheritable Class SilaInvoiceReapprovalService
             Dim documentType As Integer = ReadInt(row, "DocumentType")
             ' ApplyPreviewMetadata only fills fields the service left blank or zero, so service
             ' values take precedence.
-            Dim lineResult As SilaInvoiceReapprovalLineResult = SilaInvoiceEntryService.ReapproveExistingInvoiceFromTelegram(fatoraId, documentType, logContext)
+            Dim lineResult As VelratoInvoiceReapprovalLineResult = SilaInvoiceEntryService.ReapproveExistingInvoiceFromTelegram(fatoraId, documentType, logContext)
             ApplyPreviewMetadata(lineResult, row)
             AddLineResultRow(resultTable, lineResult)
 
@@ -332,7 +332,7 @@ Public NotInheritable Class SilaInvoiceReapprovalService
             Dim row As DataRow = executableRows(i)
             Dim fatoraId As Integer = ReadInt(row, "FatoraID")
             Dim documentType As Integer = ReadInt(row, "DocumentType")
-            Dim lineResult As SilaInvoiceReapprovalLineResult = SilaInvoiceEntryService.ReapproveExistingInvoiceFromTelegram(fatoraId, documentType, logContext)
+            Dim lineResult As VelratoInvoiceReapprovalLineResult = SilaInvoiceEntryService.ReapproveExistingInvoiceFromTelegram(fatoraId, documentType, logContext)
             ApplyPreviewMetadata(lineResult, row)
             AddLineResultRow(resultTable, lineResult)
 
@@ -491,7 +491,7 @@ Public NotInheritable Class SilaInvoiceReapprovalService
     Private Shared Sub ResolveDateRange(draft As SilaInvoiceReapprovalDraft,
                                         userText As String,
                                         logContext As SilaAiLogContext)
-        Dim dateRange As SilaPlanDateRange = SilaDateRangeResolver.Resolve(userText, New SilaPlanDateRange(), logContext)
+        Dim dateRange As VelratoPlanDateRange = SilaDateRangeResolver.Resolve(userText, New VelratoPlanDateRange(), logContext)
         If dateRange IsNot Nothing AndAlso
            Not String.IsNullOrWhiteSpace(dateRange.From) AndAlso
            Not String.IsNullOrWhiteSpace(dateRange.To) Then
@@ -568,13 +568,13 @@ Public NotInheritable Class SilaInvoiceReapprovalService
         End If
 
         Dim sheets As DataTable = LoadSalesSheets(logContext)
-        Dim options As New List(Of SilaSuggestionOption)()
+        Dim options As New List(Of VelratoSuggestionOption)()
         If sheets IsNot Nothing Then
             For Each row As DataRow In sheets.Rows
                 Dim sheetId As Integer = ReadInt(row, "SheetID")
                 If sheetId <= 0 Then Continue For
                 If Not SilaPermissionService.CanUseSheetForCurrentContext(sheetId, logContext) Then Continue For
-                options.Add(New SilaSuggestionOption() With {
+                options.Add(New VelratoSuggestionOption() With {
                     .EntityType = PendingSheet,
                     .EntityId = sheetId,
                     .Label = Convert.ToString(row("SheetName")).Trim(),
@@ -839,7 +839,7 @@ ORDER BY b.FatoraID"
         Return String.Join("، ", values.ConvertAll(Function(id) id.ToString(CultureInfo.InvariantCulture)).ToArray())
     End Function
 
-    Private Shared Sub ApplyPreviewMetadata(result As SilaInvoiceReapprovalLineResult,
+    Private Shared Sub ApplyPreviewMetadata(result As VelratoInvoiceReapprovalLineResult,
                                             row As DataRow)
         If result Is Nothing OrElse row Is Nothing Then Return
         If result.DocumentType <= 0 Then result.DocumentType = ReadInt(row, "DocumentType")
@@ -968,11 +968,11 @@ ORDER BY b.FatoraID"
     End Function
 
     Private Shared Function BuildSheetKeyboard(sessionId As String,
-                                               options As List(Of SilaSuggestionOption),
+                                               options As List(Of VelratoSuggestionOption),
                                                logContext As SilaAiLogContext) As InlineKeyboardMarkup
         Dim rows As New List(Of InlineKeyboardButton())()
         If options IsNot Nothing Then
-            For Each sheetOption As SilaSuggestionOption In options
+            For Each sheetOption As VelratoSuggestionOption In options
                 If sheetOption Is Nothing OrElse sheetOption.EntityId <= 0 Then Continue For
                 Dim callbackData As String = "invreapp_sheet|" & sessionId & "|" & sheetOption.EntityId.ToString(CultureInfo.InvariantCulture)
                 Dim label As String = sheetOption.EntityId.ToString(CultureInfo.InvariantCulture) & " - " & sheetOption.Label
@@ -988,7 +988,7 @@ ORDER BY b.FatoraID"
     Private Shared Function SaveDraftSession(chatId As Long,
                                              draft As SilaInvoiceReapprovalDraft,
                                              pendingType As String,
-                                             options As List(Of SilaSuggestionOption)) As SilaPendingPlanSession
+                                             options As List(Of VelratoSuggestionOption)) As SilaPendingPlanSession
         ' A draft keeps its session id across saves until it is cleared. New ids are 12 hex
         ' characters from a GUID, which keeps callback data within Telegram's 64-byte limit.
         If String.IsNullOrWhiteSpace(draft.SessionId) Then
@@ -1012,7 +1012,7 @@ ORDER BY b.FatoraID"
         session.CreatedAt = DateTime.Now
         ' Buttons stop working after 15 minutes, because lookups of an expired plan fail.
         session.ExpiresAt = DateTime.Now.AddMinutes(15)
-        session.Options = If(options, New List(Of SilaSuggestionOption)())
+        session.Options = If(options, New List(Of VelratoSuggestionOption)())
         SilaAiSessionStore.SavePendingPlan(session)
         Return session
     End Function
@@ -1064,7 +1064,7 @@ ORDER BY b.FatoraID"
     End Function
 
     Private Shared Sub AddLineResultRow(dt As DataTable,
-                                        result As SilaInvoiceReapprovalLineResult)
+                                        result As VelratoInvoiceReapprovalLineResult)
         If dt Is Nothing OrElse result Is Nothing Then Return
         Dim row As DataRow = dt.NewRow()
         row("FatoraID") = result.FatoraID

@@ -13,12 +13,12 @@ Imports System.Threading.Tasks
 Public NotInheritable Class SilaInvoiceWorkspaceDashboardProvider
     Implements ISilaWorkspaceDashboardProvider
 
-    Private ReadOnly _profile As SilaWorkspaceInvoiceProfile
+    Private ReadOnly _profile As VelratoWorkspaceInvoiceProfile
 
-    Public Sub New(profile As SilaWorkspaceInvoiceProfile)
+    Public Sub New(profile As VelratoWorkspaceInvoiceProfile)
         ' A null profile falls back to the sales profile, so _profile is never null in the
         ' members below.
-        _profile = If(profile, SilaWorkspaceInvoiceProfile.CreateSales())
+        _profile = If(profile, VelratoWorkspaceInvoiceProfile.CreateSales())
     End Sub
 
     Public ReadOnly Property CanViewAmounts As Boolean Implements ISilaWorkspaceDashboardProvider.CanViewAmounts
@@ -31,11 +31,11 @@ Public NotInheritable Class SilaInvoiceWorkspaceDashboardProvider
         Return SilaSalesWorkspaceDataService.LoadAllowedSheetsAsync(_profile.DocumentTypes, cancellationToken)
     End Function
 
-    Public Function LoadAnalyticsAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceDashboardSnapshot) Implements ISilaWorkspaceDashboardProvider.LoadAnalyticsAsync
+    Public Function LoadAnalyticsAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot) Implements ISilaWorkspaceDashboardProvider.LoadAnalyticsAsync
         Return SilaSalesWorkspaceDataService.LoadAnalyticsAsync(context, cancellationToken)
     End Function
 
-    Public Function LoadMovementPageAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage) Implements ISilaWorkspaceDashboardProvider.LoadMovementPageAsync
+    Public Function LoadMovementPageAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage) Implements ISilaWorkspaceDashboardProvider.LoadMovementPageAsync
         Return SilaSalesWorkspaceDataService.LoadMovementPageAsync(context, cancellationToken)
     End Function
 End Class

@@ -95,15 +95,15 @@ Public NotInheritable Class SilaItemCategorySelectorLogic
     End Function
 
     Public Shared Function BuildSelectableCategories(
-        values As IEnumerable(Of SilaItemCategoryLookup),
+        values As IEnumerable(Of VelratoItemCategoryLookup),
         includeInactive As Boolean,
-        currentCategoryID As Long?) As List(Of SilaItemCategoryLookup)
+        currentCategoryID As Long?) As List(Of VelratoItemCategoryLookup)
 
-        Dim result As New List(Of SilaItemCategoryLookup)()
+        Dim result As New List(Of VelratoItemCategoryLookup)()
         If values Is Nothing Then Return result
 
-        Dim allRows As New List(Of SilaItemCategoryLookup)()
-        Dim byID As New Dictionary(Of Long, SilaItemCategoryLookup)()
+        Dim allRows As New List(Of VelratoItemCategoryLookup)()
+        Dim byID As New Dictionary(Of Long, VelratoItemCategoryLookup)()
         For Each item In values
             If item Is Nothing Then Continue For
             allRows.Add(item)
@@ -143,7 +143,7 @@ Public NotInheritable Class SilaItemCategorySelectorLogic
         Return result
     End Function
 
-    Public Shared Function MatchesSearch(value As SilaItemCategoryLookup, searchText As String) As Boolean
+    Public Shared Function MatchesSearch(value As VelratoItemCategoryLookup, searchText As String) As Boolean
         If value Is Nothing Then Return False
 
         Dim search = (If(searchText, "")).Trim()
@@ -157,13 +157,13 @@ Public NotInheritable Class SilaItemCategorySelectorLogic
                Contains(value.DisplayPath, search)
     End Function
 
-    Public Shared Function FindBestSearchMatch(values As IEnumerable(Of SilaItemCategoryLookup), searchText As String) As SilaItemCategoryLookup
+    Public Shared Function FindBestSearchMatch(values As IEnumerable(Of VelratoItemCategoryLookup), searchText As String) As VelratoItemCategoryLookup
         If values Is Nothing Then Return Nothing
 
         Dim search = (If(searchText, "")).Trim()
         If search = "" Then Return Nothing
 
-        Dim bestRow As SilaItemCategoryLookup = Nothing
+        Dim bestRow As VelratoItemCategoryLookup = Nothing
         Dim bestRank = Integer.MaxValue
         For Each item In values
             If item Is Nothing OrElse Not MatchesSearch(item, search) Then Continue For
@@ -179,15 +179,15 @@ Public NotInheritable Class SilaItemCategorySelectorLogic
         Return bestRow
     End Function
 
-    Public Shared Function CanSelectCategory(value As SilaItemCategoryLookup, includeInactive As Boolean) As Boolean
+    Public Shared Function CanSelectCategory(value As VelratoItemCategoryLookup, includeInactive As Boolean) As Boolean
         Return value IsNot Nothing AndAlso (includeInactive OrElse value.IsActive)
     End Function
 
-    Public Shared Function IsSelfOrDescendant(values As IEnumerable(Of SilaItemCategoryLookup), categoryID As Long, candidateParentID As Long) As Boolean
+    Public Shared Function IsSelfOrDescendant(values As IEnumerable(Of VelratoItemCategoryLookup), categoryID As Long, candidateParentID As Long) As Boolean
         If categoryID <= 0 OrElse candidateParentID <= 0 Then Return False
         If categoryID = candidateParentID Then Return True
 
-        Dim byID As New Dictionary(Of Long, SilaItemCategoryLookup)()
+        Dim byID As New Dictionary(Of Long, VelratoItemCategoryLookup)()
         If values IsNot Nothing Then
             For Each item In values
                 If item Is Nothing Then Continue For
@@ -218,7 +218,7 @@ Public NotInheritable Class SilaItemCategorySelectorLogic
     ''' Rank -1 is an exact hierarchy code, 0 an exact code or name, 1 a name prefix, and 2 a
     ''' substring of the name or a path. Rank 3 covers matches on a code substring only.
     ''' </summary>
-    Private Shared Function SearchRank(value As SilaItemCategoryLookup, search As String) As Integer
+    Private Shared Function SearchRank(value As VelratoItemCategoryLookup, search As String) As Integer
         If String.Equals(If(value.DisplayHierarchyCode, "").Trim(), search, StringComparison.CurrentCultureIgnoreCase) Then Return -1
         If String.Equals(If(value.CategoryCode, "").Trim(), search, StringComparison.CurrentCultureIgnoreCase) OrElse
            String.Equals(If(value.CategoryName, "").Trim(), search, StringComparison.CurrentCultureIgnoreCase) Then

@@ -38,5 +38,5 @@ Public Class SilaItemDuplicateCheckResult
     ''' <summary>
     ''' Starts as an empty list, so callers get an empty list when none are added.
     ''' </summary>
-    Public Property Suggestions As New List(Of SilaSuggestionOption)()
+    Public Property Suggestions As New List(Of VelratoSuggestionOption)()
 End Class

@@ -98,7 +98,7 @@ ORDER BY COUNT(*) DESC, CONVERT(NVARCHAR(100), UnitName) ASC",
         End If
 
         ' The resolver is consulted only when no exact name match exists.
-        Dim resolve = SilaItemResolver.Resolve(New SilaEntityRef("item") With {.Text = cleanName}, logContext)
+        Dim resolve = SilaItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = cleanName}, logContext)
         If resolve IsNot Nothing Then
             If resolve.ResolvedEntity IsNot Nothing AndAlso resolve.ResolvedEntity.Id.HasValue Then
                 Dim mode As String = If(resolve.ResolvedEntity.MatchMode, "").Trim.ToLowerInvariant
@@ -154,7 +154,7 @@ ORDER BY COUNT(*) DESC, CONVERT(NVARCHAR(100), UnitName) ASC",
         ' Prices and the low-stock level are clamped to zero or above and rounded to 3 places, so
         ' an ItemCost of -5 is saved as 0. ItemMelsavel, ItemType and ItemStopHaraka are always
         ' written as 0.
-        Dim creation = SilaItemCreationService.CreateItem(New SilaItemCreationRequest() With {
+        Dim creation = SilaItemCreationService.CreateItem(New VelratoItemCreationRequest() With {
             .ItemName = draft.ItemName,
             .ItemCode = draft.ItemCode,
             .ItemCategoryID = draft.ItemCategoryID,
@@ -206,9 +206,9 @@ ORDER BY COUNT(*) DESC, CONVERT(NVARCHAR(100), UnitName) ASC",
     ''' A null draft yields a failure result rather than an exception. Unlike SaveItem, fields are
     ''' not cleaned and the connection string is not checked.
     ''' </summary>
-    Public Shared Function ValidateCreationMasters(draft As SilaItemEntryDraft) As SilaItemCreationResult
+    Public Shared Function ValidateCreationMasters(draft As SilaItemEntryDraft) As VelratoItemCreationResult
         If draft Is Nothing Then
-            Return SilaItemCreationResult.Failure(
+            Return VelratoItemCreationResult.Failure(
                 SilaItemCreationStatus.ValidationFailed,
                 "ITEM_REQUEST_REQUIRED",
                 "بيانات الصنف غير صالحة.",
@@ -216,7 +216,7 @@ ORDER BY COUNT(*) DESC, CONVERT(NVARCHAR(100), UnitName) ASC",
         End If
 
         Dim conStr = SilaSqlExecutor.GetConnectionString()
-        Return SilaItemCreationService.ValidateMasterSelection(New SilaItemCreationRequest() With {
+        Return SilaItemCreationService.ValidateMasterSelection(New VelratoItemCreationRequest() With {
             .ItemName = draft.ItemName,
             .ItemCategoryID = draft.ItemCategoryID,
             .CategoryCode = draft.CategoryCode,
@@ -326,8 +326,8 @@ ORDER BY COUNT(*) DESC, CONVERT(NVARCHAR(100), UnitName) ASC",
         End Using
     End Function
 
-    Private Shared Function BuildOptions(dt As DataTable, matchMode As String) As List(Of SilaSuggestionOption)
-        Dim options As New List(Of SilaSuggestionOption)()
+    Private Shared Function BuildOptions(dt As DataTable, matchMode As String) As List(Of VelratoSuggestionOption)
+        Dim options As New List(Of VelratoSuggestionOption)()
         For Each row As DataRow In dt.Rows
             ' ItemCode is optional in the table. When it is missing or blank, the ItemID text is
             ' shown instead.
@@ -335,7 +335,7 @@ ORDER BY COUNT(*) DESC, CONVERT(NVARCHAR(100), UnitName) ASC",
             Dim itemId = Convert.ToString(row("ItemID"), CultureInfo.InvariantCulture).Trim()
             Dim secondaryLabel = If(itemCode <> "", itemCode, itemId)
 
-            options.Add(New SilaSuggestionOption() With {
+            options.Add(New VelratoSuggestionOption() With {
                 .EntityType = "item",
                 .EntityId = Convert.ToInt32(row("ItemID"), CultureInfo.InvariantCulture),
                 .Label = Convert.ToString(row("ItemName"), CultureInfo.InvariantCulture).Trim(),
@@ -347,8 +347,8 @@ ORDER BY COUNT(*) DESC, CONVERT(NVARCHAR(100), UnitName) ASC",
         Return options
     End Function
 
-    Private Shared Function ToSuggestion(entity As SilaEntityRef, matchMode As String, score As Decimal) As SilaSuggestionOption
-        Return New SilaSuggestionOption() With {
+    Private Shared Function ToSuggestion(entity As VelratoEntityRef, matchMode As String, score As Decimal) As VelratoSuggestionOption
+        Return New VelratoSuggestionOption() With {
             .EntityType = "item",
             .EntityId = If(entity?.Id, 0),
             .Label = If(entity?.Name, ""),

@@ -10,9 +10,9 @@ Public NotInheritable Class SilaItemFilterDimensionFilterController
     Private ReadOnly _connectionString As String
     Private ReadOnly _includeInactive As Boolean
 
-    Private _groups As New List(Of SilaItemFilterGroupLookup)
-    Private _classifications As New List(Of SilaItemFilterClassificationLookup)
-    Private _allClassifications As New List(Of SilaItemFilterClassificationLookup)
+    Private _groups As New List(Of VelratoItemFilterGroupLookup)
+    Private _classifications As New List(Of VelratoItemFilterClassificationLookup)
+    Private _allClassifications As New List(Of VelratoItemFilterClassificationLookup)
     Private _binding As Boolean
 
     Public Sub New(ByVal groupEditor As ComboBoxEdit,
@@ -188,7 +188,7 @@ Public NotInheritable Class SilaItemFilterDimensionFilterController
     End Sub
 
     Private Sub LoadClassifications(ByVal groupID As Long?)
-        _classifications = New List(Of SilaItemFilterClassificationLookup)()
+        _classifications = New List(Of VelratoItemFilterClassificationLookup)()
         _classificationEditor.Properties.Items.Clear()
         _classifications = SilaItemFilterDimensionService.LoadClassifications(_connectionString, groupID, _includeInactive)
         For Each c In _classifications
@@ -196,8 +196,8 @@ Public NotInheritable Class SilaItemFilterDimensionFilterController
         Next
     End Sub
 
-    Private Shared Function SelectClassifications(ByVal source As IEnumerable(Of SilaItemFilterClassificationLookup), ByVal groupID As Long?) As List(Of SilaItemFilterClassificationLookup)
-        Dim result As New List(Of SilaItemFilterClassificationLookup)()
+    Private Shared Function SelectClassifications(ByVal source As IEnumerable(Of VelratoItemFilterClassificationLookup), ByVal groupID As Long?) As List(Of VelratoItemFilterClassificationLookup)
+        Dim result As New List(Of VelratoItemFilterClassificationLookup)()
         ' Empty result for a null source, no group, or a group ID of zero or less; classifications
         ' are never listed without a group.
         If source Is Nothing OrElse Not groupID.HasValue OrElse groupID.Value <= 0 Then Return result
@@ -239,7 +239,7 @@ Public NotInheritable Class SilaItemFilterDimensionFilterController
         Next
     End Sub
 
-    Private Function FindGroup(ByVal text As String) As SilaItemFilterGroupLookup
+    Private Function FindGroup(ByVal text As String) As VelratoItemFilterGroupLookup
         Dim value = NormalizeDisplayText(text)
         For Each item In _groups
             ' Case-insensitive under the current culture; with duplicate names the first loaded
@@ -249,7 +249,7 @@ Public NotInheritable Class SilaItemFilterDimensionFilterController
         Return Nothing
     End Function
 
-    Private Function FindClassification(ByVal text As String) As SilaItemFilterClassificationLookup
+    Private Function FindClassification(ByVal text As String) As VelratoItemFilterClassificationLookup
         Dim value = NormalizeDisplayText(text)
         For Each item In _classifications
             If String.Equals(item.ClassificationName, value, StringComparison.CurrentCultureIgnoreCase) Then Return item

@@ -21,8 +21,8 @@ Public NotInheritable Class SilaItemFilterDimensionService
     Private Const DefinitionLockResource As String = "TelvaBex:ItemFilterDimensionDefinitions"
 
     Public Shared Function LoadGroups(connectionString As String,
-                                      Optional includeInactive As Boolean = False) As List(Of SilaItemFilterGroupLookup)
-        Dim rows As New List(Of SilaItemFilterGroupLookup)()
+                                      Optional includeInactive As Boolean = False) As List(Of VelratoItemFilterGroupLookup)
+        Dim rows As New List(Of VelratoItemFilterGroupLookup)()
         Using connection As New SqlConnection(RequireConnectionString(connectionString))
             connection.Open()
             Dim sql As String = "SELECT FilterGroupID,GroupName,IsActive " &
@@ -31,7 +31,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
             Using cmd As New SqlCommand(sql, connection)
                 Using reader As SqlDataReader = cmd.ExecuteReader()
                     While reader.Read()
-                        rows.Add(New SilaItemFilterGroupLookup() With {
+                        rows.Add(New VelratoItemFilterGroupLookup() With {
                             .FilterGroupID = reader.GetInt64(0),
                             .GroupName = reader.GetString(1),
                             .IsActive = reader.GetBoolean(2)})
@@ -46,7 +46,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
 
     Public Shared Function LoadGroupsAsync(connectionString As String,
                                            includeInactive As Boolean,
-                                           cancellationToken As CancellationToken) As Task(Of List(Of SilaItemFilterGroupLookup))
+                                           cancellationToken As CancellationToken) As Task(Of List(Of VelratoItemFilterGroupLookup))
         ' The connection string is checked here, before the task starts, so a blank string throws
         ' to the caller directly instead of faulting the returned task.
         Dim str As String = RequireConnectionString(connectionString)
@@ -55,7 +55,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
 
     Public Shared Function LoadLookupSnapshotAsync(connectionString As String,
                                                    includeInactive As Boolean,
-                                                   cancellationToken As CancellationToken) As Task(Of SilaItemFilterLookupSnapshot)
+                                                   cancellationToken As CancellationToken) As Task(Of VelratoItemFilterLookupSnapshot)
         Dim str As String = RequireConnectionString(connectionString)
         Return RunReadOffUi(
             Function(driverToken) LoadLookupSnapshotCoreAsync(str, includeInactive, driverToken),
@@ -64,9 +64,9 @@ Public NotInheritable Class SilaItemFilterDimensionService
 
     Private Shared Async Function LoadLookupSnapshotCoreAsync(connectionString As String,
                                                               includeInactive As Boolean,
-                                                              cancellationToken As CancellationToken) As Task(Of SilaItemFilterLookupSnapshot)
-        Dim groups As New List(Of SilaItemFilterGroupLookup)()
-        Dim classifications As New List(Of SilaItemFilterClassificationLookup)()
+                                                              cancellationToken As CancellationToken) As Task(Of VelratoItemFilterLookupSnapshot)
+        Dim groups As New List(Of VelratoItemFilterGroupLookup)()
+        Dim classifications As New List(Of VelratoItemFilterClassificationLookup)()
         Using connection As New SqlConnection(connectionString)
             Await connection.OpenAsync(cancellationToken).ConfigureAwait(False)
             Dim sql As String =
@@ -80,7 +80,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
             Using command As New SqlCommand(sql, connection)
                 Using reader As SqlDataReader = Await command.ExecuteReaderAsync(cancellationToken).ConfigureAwait(False)
                     While Await reader.ReadAsync(cancellationToken).ConfigureAwait(False)
-                        groups.Add(New SilaItemFilterGroupLookup() With {
+                        groups.Add(New VelratoItemFilterGroupLookup() With {
                             .FilterGroupID = reader.GetInt64(0),
                             .GroupName = reader.GetString(1),
                             .IsActive = reader.GetBoolean(2)})
@@ -88,7 +88,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
                     ' Both result sets come from one batch: groups first, then classifications.
                     If Await reader.NextResultAsync(cancellationToken).ConfigureAwait(False) Then
                         While Await reader.ReadAsync(cancellationToken).ConfigureAwait(False)
-                            classifications.Add(New SilaItemFilterClassificationLookup() With {
+                            classifications.Add(New VelratoItemFilterClassificationLookup() With {
                                 .FilterClassificationID = reader.GetInt64(0),
                                 .FilterGroupID = If(reader.IsDBNull(1), New Long?(), New Long?(reader.GetInt64(1))),
                                 .ClassificationName = reader.GetString(2),
@@ -98,7 +98,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
                 End Using
             End Using
         End Using
-        Return New SilaItemFilterLookupSnapshot() With {
+        Return New VelratoItemFilterLookupSnapshot() With {
             .Groups = groups,
             .Classifications = classifications
         }
@@ -106,8 +106,8 @@ Public NotInheritable Class SilaItemFilterDimensionService
 
     Private Shared Async Function LoadGroupsCoreAsync(connectionString As String,
                                                       includeInactive As Boolean,
-                                                      cancellationToken As CancellationToken) As Task(Of List(Of SilaItemFilterGroupLookup))
-        Dim rows As New List(Of SilaItemFilterGroupLookup)()
+                                                      cancellationToken As CancellationToken) As Task(Of List(Of VelratoItemFilterGroupLookup))
+        Dim rows As New List(Of VelratoItemFilterGroupLookup)()
         Using connection As New SqlConnection(connectionString)
             Await connection.OpenAsync(cancellationToken).ConfigureAwait(False)
             Dim sql As String = "SELECT FilterGroupID,GroupName,IsActive " &
@@ -116,7 +116,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
             Using cmd As New SqlCommand(sql, connection)
                 Using reader As SqlDataReader = Await cmd.ExecuteReaderAsync(cancellationToken).ConfigureAwait(False)
                     While Await reader.ReadAsync(cancellationToken).ConfigureAwait(False)
-                        rows.Add(New SilaItemFilterGroupLookup() With {
+                        rows.Add(New VelratoItemFilterGroupLookup() With {
                             .FilterGroupID = reader.GetInt64(0),
                             .GroupName = reader.GetString(1),
                             .IsActive = reader.GetBoolean(2)})
@@ -129,8 +129,8 @@ Public NotInheritable Class SilaItemFilterDimensionService
 
     Public Shared Function LoadClassifications(connectionString As String,
                                                 filterGroupID As Long?,
-                                                Optional includeInactive As Boolean = False) As List(Of SilaItemFilterClassificationLookup)
-        Dim rows As New List(Of SilaItemFilterClassificationLookup)()
+                                                Optional includeInactive As Boolean = False) As List(Of VelratoItemFilterClassificationLookup)
+        Dim rows As New List(Of VelratoItemFilterClassificationLookup)()
         If filterGroupID.HasValue AndAlso filterGroupID.Value <= 0 Then Return rows
         Using connection As New SqlConnection(RequireConnectionString(connectionString))
             connection.Open()
@@ -142,7 +142,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
                 cmd.Parameters.Add("@GroupID", SqlDbType.BigInt).Value = DbGroupID(filterGroupID)
                 Using reader As SqlDataReader = cmd.ExecuteReader()
                     While reader.Read()
-                        rows.Add(New SilaItemFilterClassificationLookup() With {
+                        rows.Add(New VelratoItemFilterClassificationLookup() With {
                             .FilterClassificationID = reader.GetInt64(0),
                             .FilterGroupID = If(reader.IsDBNull(1), New Long?(), CType(reader.GetInt64(1), Long?)),
                             .ClassificationName = reader.GetString(2),
@@ -157,10 +157,10 @@ Public NotInheritable Class SilaItemFilterDimensionService
     Public Shared Function LoadClassificationsAsync(connectionString As String,
                                                     filterGroupID As Long,
                                                     includeInactive As Boolean,
-                                                    cancellationToken As CancellationToken) As Task(Of List(Of SilaItemFilterClassificationLookup))
+                                                    cancellationToken As CancellationToken) As Task(Of List(Of VelratoItemFilterClassificationLookup))
         ' A non-positive group returns a completed empty list, without checking the connection
         ' string. The async path cannot load ungrouped classifications.
-        If filterGroupID <= 0 Then Return Task.FromResult(New List(Of SilaItemFilterClassificationLookup)())
+        If filterGroupID <= 0 Then Return Task.FromResult(New List(Of VelratoItemFilterClassificationLookup)())
         Dim str As String = RequireConnectionString(connectionString)
         Return RunReadOffUi(
             Function(driverToken) LoadClassificationsCoreAsync(str, filterGroupID, includeInactive, driverToken),
@@ -170,8 +170,8 @@ Public NotInheritable Class SilaItemFilterDimensionService
     Private Shared Async Function LoadClassificationsCoreAsync(connectionString As String,
                                                                filterGroupID As Long,
                                                                includeInactive As Boolean,
-                                                               cancellationToken As CancellationToken) As Task(Of List(Of SilaItemFilterClassificationLookup))
-        Dim rows As New List(Of SilaItemFilterClassificationLookup)()
+                                                               cancellationToken As CancellationToken) As Task(Of List(Of VelratoItemFilterClassificationLookup))
+        Dim rows As New List(Of VelratoItemFilterClassificationLookup)()
         If filterGroupID <= 0 Then Return rows
         Using connection As New SqlConnection(connectionString)
             Await connection.OpenAsync(cancellationToken).ConfigureAwait(False)
@@ -182,7 +182,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
                 cmd.Parameters.Add("@GroupID", SqlDbType.BigInt).Value = filterGroupID
                 Using reader As SqlDataReader = Await cmd.ExecuteReaderAsync(cancellationToken).ConfigureAwait(False)
                     While Await reader.ReadAsync(cancellationToken).ConfigureAwait(False)
-                        rows.Add(New SilaItemFilterClassificationLookup() With {
+                        rows.Add(New VelratoItemFilterClassificationLookup() With {
                             .FilterClassificationID = reader.GetInt64(0),
                             .FilterGroupID = reader.GetInt64(1),
                             .ClassificationName = reader.GetString(2),
@@ -237,7 +237,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
                                            connection As SqlConnection, transaction As SqlTransaction,
                                            Optional allowInactiveSelection As Boolean = False,
                                            Optional preservedGroupID As Long? = Nothing,
-                                           Optional preservedClassificationID As Long? = Nothing) As SilaItemFilterDimensionResolution
+                                           Optional preservedClassificationID As Long? = Nothing) As VelratoItemFilterDimensionResolution
         ' This method writes through the caller's connection and transaction and never commits.
         ' The caller decides whether any created rows persist.
         ValidateContext(connection, transaction)
@@ -249,7 +249,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
         ' When neither dimension is given, no lock is taken and nothing is written; the result
         ' carries nulls and empty names.
         If Not groupParticipates AndAlso Not classificationParticipates Then
-            Return New SilaItemFilterDimensionResolution() With {
+            Return New VelratoItemFilterDimensionResolution() With {
                 .FilterGroupID = Nothing,
                 .FilterClassificationID = Nothing,
                 .GroupName = "",
@@ -274,7 +274,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
         End If
 
         If Not classificationParticipates Then
-            Return New SilaItemFilterDimensionResolution() With {
+            Return New VelratoItemFilterDimensionResolution() With {
                 .FilterGroupID = groupID,
                 .FilterClassificationID = Nothing,
                 .GroupName = normalizedGroup,
@@ -312,7 +312,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
                  preservedClassificationID.Value = filterClassificationID.Value),
             classificationCreated)
 
-        Return New SilaItemFilterDimensionResolution() With {
+        Return New VelratoItemFilterDimensionResolution() With {
             .FilterGroupID = groupID,
             .FilterClassificationID = classificationID,
             .GroupName = normalizedGroup,
@@ -324,7 +324,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
     Public Shared Function RenameGroup(connectionString As String,
                                        filterGroupID As Long,
                                        newName As String,
-                                       userNo As Long) As SilaItemMasterSaveResult
+                                       userNo As Long) As VelratoItemMasterSaveResult
         Return RenameDefinition(connectionString, "TblItemFilterGroup", "FilterGroupID",
                                 filterGroupID, "GroupName", newName, userNo)
     End Function
@@ -332,7 +332,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
     Public Shared Function RenameClassification(connectionString As String,
                                                 filterClassificationID As Long,
                                                 newName As String,
-                                                userNo As Long) As SilaItemMasterSaveResult
+                                                userNo As Long) As VelratoItemMasterSaveResult
         Return RenameDefinition(connectionString, "TblItemFilterClassification", "FilterClassificationID",
                                 filterClassificationID, "ClassificationName", newName, userNo)
     End Function
@@ -340,9 +340,9 @@ Public NotInheritable Class SilaItemFilterDimensionService
     Public Shared Function SetGroupActive(connectionString As String,
                                           filterGroupID As Long,
                                           isActive As Boolean,
-                                          userNo As Long) As SilaItemMasterSaveResult
+                                          userNo As Long) As VelratoItemMasterSaveResult
         If filterGroupID <= 0 Then
-            Return SilaItemMasterSaveResult.Failure(
+            Return VelratoItemMasterSaveResult.Failure(
                 SilaItemMasterSaveStatus.NotFound, "المجموعة غير موجودة.", 0)
         End If
 
@@ -361,7 +361,7 @@ Public NotInheritable Class SilaItemFilterDimensionService
                             ' non-deleted classifications. Turning on a group has no precondition.
                             If Convert.ToInt32(command.ExecuteScalar(), CultureInfo.InvariantCulture) > 0 Then
                                 transaction.Rollback()
-                                Return SilaItemMasterSaveResult.Failure(
+                                Return VelratoItemMasterSaveResult.Failure(
                                     SilaItemMasterSaveStatus.Protected,
                                     "لا يمكن إيقاف المجموعة قبل إيقاف تصنيفاتها النشطة.",
                                     filterGroupID)
@@ -372,15 +372,15 @@ Public NotInheritable Class SilaItemFilterDimensionService
                     If UpdateActive(connection, transaction, "TblItemFilterGroup", "FilterGroupID",
                                     filterGroupID, isActive, userNo) = 0 Then
                         transaction.Rollback()
-                        Return SilaItemMasterSaveResult.Failure(
+                        Return VelratoItemMasterSaveResult.Failure(
                             SilaItemMasterSaveStatus.NotFound, "المجموعة غير موجودة.", 0)
                     End If
                     transaction.Commit()
                 End Using
             End Using
-            Return SilaItemMasterSaveResult.Saved(filterGroupID)
+            Return VelratoItemMasterSaveResult.Saved(filterGroupID)
         Catch ex As Exception
-            Return SilaItemMasterSaveResult.Failure(
+            Return VelratoItemMasterSaveResult.Failure(
                 SilaItemMasterSaveStatus.ValidationFailed, ex.Message, filterGroupID)
         End Try
     End Function
@@ -388,9 +388,9 @@ Public NotInheritable Class SilaItemFilterDimensionService
     Public Shared Function SetClassificationActive(connectionString As String,
                                                    filterClassificationID As Long,
                                                    isActive As Boolean,
-                                                   userNo As Long) As SilaItemMasterSaveResult
+                                                   userNo As Long) As VelratoItemMasterSaveResult
         If filterClassificationID <= 0 Then
-            Return SilaItemMasterSaveResult.Failure(
+            Return VelratoItemMasterSaveResult.Failure(
                 SilaItemMasterSaveStatus.NotFound, "التصنيف غير موجود.", 0)
         End If
 
@@ -419,15 +419,15 @@ Public NotInheritable Class SilaItemFilterDimensionService
                     If UpdateActive(connection, transaction, "TblItemFilterClassification", "FilterClassificationID",
                                     filterClassificationID, isActive, userNo) = 0 Then
                         transaction.Rollback()
-                        Return SilaItemMasterSaveResult.Failure(
+                        Return VelratoItemMasterSaveResult.Failure(
                             SilaItemMasterSaveStatus.NotFound, "التصنيف غير موجود.", 0)
                     End If
                     transaction.Commit()
                 End Using
             End Using
-            Return SilaItemMasterSaveResult.Saved(filterClassificationID)
+            Return VelratoItemMasterSaveResult.Saved(filterClassificationID)
         Catch ex As Exception
-            Return SilaItemMasterSaveResult.Failure(
+            Return VelratoItemMasterSaveResult.Failure(
                 SilaItemMasterSaveStatus.ValidationFailed, ex.Message, filterClassificationID)
         End Try
     End Function
@@ -587,12 +587,12 @@ Public NotInheritable Class SilaItemFilterDimensionService
                                              entityID As Long,
                                              nameColumn As String,
                                              newName As String,
-                                             userNo As Long) As SilaItemMasterSaveResult
+                                             userNo As Long) As VelratoItemMasterSaveResult
         Dim name As String = NormalizeName(newName)
         ' A blank name after trimming, or a non-positive ID, fails before any connection is
         ' opened.
         If entityID <= 0 OrElse name = "" Then
-            Return SilaItemMasterSaveResult.Failure(
+            Return VelratoItemMasterSaveResult.Failure(
                 SilaItemMasterSaveStatus.ValidationFailed, "الاسم مطلوب.", entityID)
         End If
 
@@ -613,19 +613,19 @@ Public NotInheritable Class SilaItemFilterDimensionService
                         ' not depend on the active state.
                         If command.ExecuteNonQuery() <> 1 Then
                             transaction.Rollback()
-                            Return SilaItemMasterSaveResult.Failure(
+                            Return VelratoItemMasterSaveResult.Failure(
                                 SilaItemMasterSaveStatus.NotFound, "التعريف غير موجود.", entityID)
                         End If
                     End Using
                     transaction.Commit()
                 End Using
             End Using
-            Return SilaItemMasterSaveResult.Saved(entityID)
+            Return VelratoItemMasterSaveResult.Saved(entityID)
         Catch ex As SqlException When ex.Number = 2601 OrElse ex.Number = 2627
-            Return SilaItemMasterSaveResult.Failure(
+            Return VelratoItemMasterSaveResult.Failure(
                 SilaItemMasterSaveStatus.DuplicateName, "الاسم مستخدم مسبقاً.", entityID)
         Catch ex As Exception
-            Return SilaItemMasterSaveResult.Failure(
+            Return VelratoItemMasterSaveResult.Failure(
                 SilaItemMasterSaveStatus.ValidationFailed, ex.Message, entityID)
         End Try
     End Function

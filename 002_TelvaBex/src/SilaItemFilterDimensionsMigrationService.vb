@@ -47,7 +47,7 @@ Public NotInheritable Class SilaItemFilterDimensionsMigrationService
     Public Shared Function MigrateWithinTransaction(connection As SqlConnection,
                                                     transaction As SqlTransaction,
                                                     applicationVersion As String,
-                                                    appliedUser As Long) As SilaItemMasterMigrationResult
+                                                    appliedUser As Long) As VelratoItemMasterMigrationResult
         ValidateContext(connection, transaction)
         ' The lock is taken before the state is read, so concurrent runs are serialized. A second
         ' caller waits, then sees the final state and skips. Lock ownership is the transaction, so
@@ -58,7 +58,7 @@ Public NotInheritable Class SilaItemFilterDimensionsMigrationService
         Execute(connection, transaction, "SET XACT_ABORT ON;")
 
         If HasFinalState(connection, transaction) Then
-            Dim skippedResult As New SilaItemMasterMigrationResult()
+            Dim skippedResult As New VelratoItemMasterMigrationResult()
             skippedResult.Status = SilaItemMasterMigrationStatus.Skipped
             ' The counts in the result are the total number of item rows, not rows changed. The
             ' migration alters only schema.
@@ -133,7 +133,7 @@ Public NotInheritable Class SilaItemFilterDimensionsMigrationService
             Throw New InvalidOperationException("ITEM_FILTER_DIMENSIONS_FINAL_VALIDATION_FAILED")
         End If
 
-        Dim result As New SilaItemMasterMigrationResult()
+        Dim result As New VelratoItemMasterMigrationResult()
         result.Status = SilaItemMasterMigrationStatus.Migrated
         ' This counts every item, because no item data is changed.
         result.MigratedCount = ScalarInt(connection, transaction, "SELECT COUNT(*) FROM dbo.TblItem")

@@ -5,40 +5,40 @@ Public NotInheritable Class SilaItemImportProfile
     ''' Each definition lists the header aliases it accepts. The IgnoredColumn entries are
     ''' recognised in the sheet but never imported.
     ''' </summary>
-    Private Shared ReadOnly BaseColumnList As IList(Of SilaImportColumnDefinition) = New List(Of SilaImportColumnDefinition) From {
-        New SilaImportColumnDefinition("ItemName", "اسم الصنف", SilaImportColumnType.Text, True, {"اسم المادة", "اسم المنتج", "الصنف", "Item Name"}) With {.Width = 220},
-        New SilaImportColumnDefinition("ItemCode", "كود الصنف", SilaImportColumnType.Text, False, {"رمز الصنف", "Item Code"}),
-        New SilaImportColumnDefinition("ItemBarcode", "الباركود", SilaImportColumnType.Text, False, {"رقم الباركود", "باركود", "Barcode", "DefultItemBarcode"}),
-        New SilaImportColumnDefinition("CategoryPath", "الفئة", SilaImportColumnType.Text, False, {"مسار الفئة", "المسار الكامل للفئة", "اسم الفئة", "Category", "Category Path", "Category Name", "CategoryName"}) With {.Width = 200},
-        New SilaImportColumnDefinition("CategoryCode", "كود الفئة", SilaImportColumnType.Text, False, {"رمز الفئة", "Category Code"}),
-        New SilaImportColumnDefinition("GroupName", "المجموعة", SilaImportColumnType.Text, False, {"اسم المجموعة", "ItemFilterGroup", "ItemGroup", "Group"}),
-        New SilaImportColumnDefinition("ClassificationName", "التصنيف", SilaImportColumnType.Text, False, {"اسم التصنيف", "ItemFilterClassification", "ItemAltasnef", "Classification"}),
-        New SilaImportColumnDefinition("UnitName", "الوحدة", SilaImportColumnType.Text, False, {"اسم الوحدة", "الوحدة الافتراضية", "DefultUnity", "Unit"}),
-        New SilaImportColumnDefinition("ItemCost", "سعر التكلفة", SilaImportColumnType.Decimal, False, {"التكلفة", "Cost"}),
-        New SilaImportColumnDefinition("ItemSar", "السعر الأول", SilaImportColumnType.Decimal, False, {"سعر البيع", "السعر", "Price"}),
-        New SilaImportColumnDefinition("ItemSarJ", "السعر الثاني", SilaImportColumnType.Decimal, False, {"سعر الجملة"}),
-        New SilaImportColumnDefinition("ItemMelsavelLow", "حد الطلب", SilaImportColumnType.Decimal, False, {"الحد الأدنى"}),
-        New SilaImportColumnDefinition("ItemAlwasf", "الوصف", SilaImportColumnType.Text, False, {"Description"}),
-        New SilaImportColumnDefinition("ItemPartNumber", "رقم القطعة", SilaImportColumnType.Text, False, {"Part Number"}),
-        New SilaImportColumnDefinition("ItemModel", "الموديل", SilaImportColumnType.Text, False, {"Model"}),
-        New SilaImportColumnDefinition("ItemSecondName", "الاسم التجاري", SilaImportColumnType.Text, False, {"الاسم الثاني"}),
-        New SilaImportColumnDefinition("ItemStoreName", "مكان التخزين", SilaImportColumnType.Text, False, {"الرف"}),
-        New SilaImportColumnDefinition("ItemNote", "بيانات إضافية", SilaImportColumnType.Text, False, {"ملاحظات", "Note"}),
-        New SilaImportColumnDefinition("ItemID", "رقم الصنف", SilaImportColumnType.Integer, False, {"ItemID"}) With {.Width = 90},
-        SilaImportColumnDefinition.IgnoredColumn("GroupCode", {"كود المجموعة"}),
-        SilaImportColumnDefinition.IgnoredColumn("ClassificationCode", {"كود التصنيف"}),
-        SilaImportColumnDefinition.IgnoredColumn("ItemMelsavel", {"الرصيد"}),
-        SilaImportColumnDefinition.IgnoredColumn("ItemErrorNote", {"أخطاء البيانات"})}
+    Private Shared ReadOnly BaseColumnList As IList(Of VelratoImportColumnDefinition) = New List(Of VelratoImportColumnDefinition) From {
+        New VelratoImportColumnDefinition("ItemName", "اسم الصنف", SilaImportColumnType.Text, True, {"اسم المادة", "اسم المنتج", "الصنف", "Item Name"}) With {.Width = 220},
+        New VelratoImportColumnDefinition("ItemCode", "كود الصنف", SilaImportColumnType.Text, False, {"رمز الصنف", "Item Code"}),
+        New VelratoImportColumnDefinition("ItemBarcode", "الباركود", SilaImportColumnType.Text, False, {"رقم الباركود", "باركود", "Barcode", "DefultItemBarcode"}),
+        New VelratoImportColumnDefinition("CategoryPath", "الفئة", SilaImportColumnType.Text, False, {"مسار الفئة", "المسار الكامل للفئة", "اسم الفئة", "Category", "Category Path", "Category Name", "CategoryName"}) With {.Width = 200},
+        New VelratoImportColumnDefinition("CategoryCode", "كود الفئة", SilaImportColumnType.Text, False, {"رمز الفئة", "Category Code"}),
+        New VelratoImportColumnDefinition("GroupName", "المجموعة", SilaImportColumnType.Text, False, {"اسم المجموعة", "ItemFilterGroup", "ItemGroup", "Group"}),
+        New VelratoImportColumnDefinition("ClassificationName", "التصنيف", SilaImportColumnType.Text, False, {"اسم التصنيف", "ItemFilterClassification", "ItemAltasnef", "Classification"}),
+        New VelratoImportColumnDefinition("UnitName", "الوحدة", SilaImportColumnType.Text, False, {"اسم الوحدة", "الوحدة الافتراضية", "DefultUnity", "Unit"}),
+        New VelratoImportColumnDefinition("ItemCost", "سعر التكلفة", SilaImportColumnType.Decimal, False, {"التكلفة", "Cost"}),
+        New VelratoImportColumnDefinition("ItemSar", "السعر الأول", SilaImportColumnType.Decimal, False, {"سعر البيع", "السعر", "Price"}),
+        New VelratoImportColumnDefinition("ItemSarJ", "السعر الثاني", SilaImportColumnType.Decimal, False, {"سعر الجملة"}),
+        New VelratoImportColumnDefinition("ItemMelsavelLow", "حد الطلب", SilaImportColumnType.Decimal, False, {"الحد الأدنى"}),
+        New VelratoImportColumnDefinition("ItemAlwasf", "الوصف", SilaImportColumnType.Text, False, {"Description"}),
+        New VelratoImportColumnDefinition("ItemPartNumber", "رقم القطعة", SilaImportColumnType.Text, False, {"Part Number"}),
+        New VelratoImportColumnDefinition("ItemModel", "الموديل", SilaImportColumnType.Text, False, {"Model"}),
+        New VelratoImportColumnDefinition("ItemSecondName", "الاسم التجاري", SilaImportColumnType.Text, False, {"الاسم الثاني"}),
+        New VelratoImportColumnDefinition("ItemStoreName", "مكان التخزين", SilaImportColumnType.Text, False, {"الرف"}),
+        New VelratoImportColumnDefinition("ItemNote", "بيانات إضافية", SilaImportColumnType.Text, False, {"ملاحظات", "Note"}),
+        New VelratoImportColumnDefinition("ItemID", "رقم الصنف", SilaImportColumnType.Integer, False, {"ItemID"}) With {.Width = 90},
+        VelratoImportColumnDefinition.IgnoredColumn("GroupCode", {"كود المجموعة"}),
+        VelratoImportColumnDefinition.IgnoredColumn("ClassificationCode", {"كود التصنيف"}),
+        VelratoImportColumnDefinition.IgnoredColumn("ItemMelsavel", {"الرصيد"}),
+        VelratoImportColumnDefinition.IgnoredColumn("ItemErrorNote", {"أخطاء البيانات"})}
 
-    Private Shared ReadOnly ColumnList As IList(Of SilaImportColumnDefinition) = BuildColumns()
+    Private Shared ReadOnly ColumnList As IList(Of VelratoImportColumnDefinition) = BuildColumns()
 
     ' كل أعمدة بيانات الصنف الممكنة تظهر ضمن قالب الأصناف (بعد أعمدة الهوية والفئة)
-    Private Shared Function BuildColumns() As IList(Of SilaImportColumnDefinition)
-        Dim Result As New List(Of SilaImportColumnDefinition)(BaseColumnList)
+    Private Shared Function BuildColumns() As IList(Of VelratoImportColumnDefinition)
+        Dim Result As New List(Of VelratoImportColumnDefinition)(BaseColumnList)
         Dim ExistingNames As List(Of String) = BaseColumnList.Select(Function(c) c.FieldName).ToList
         ' أعمدة البيانات الجديدة تُدرج قبل الأعمدة المتجاهلة
         Dim BeforeIgnored As Integer = Result.FindIndex(Function(Column) Column.Ignored)
-        Dim DataColumns As List(Of SilaImportColumnDefinition) = SilaImportNewItemSupport.ItemDataColumns("بيانات الصنف الكاملة", ExistingNames)
+        Dim DataColumns As List(Of VelratoImportColumnDefinition) = SilaImportNewItemSupport.ItemDataColumns("بيانات الصنف الكاملة", ExistingNames)
         Result.InsertRange(If(BeforeIgnored < 0, Result.Count, BeforeIgnored), DataColumns)
         Return Result
     End Function
@@ -55,7 +55,7 @@ Public NotInheritable Class SilaItemImportProfile
         End Get
     End Property
 
-    Public Overrides ReadOnly Property Columns As IList(Of SilaImportColumnDefinition)
+    Public Overrides ReadOnly Property Columns As IList(Of VelratoImportColumnDefinition)
         Get
             Return ColumnList
         End Get
@@ -81,7 +81,7 @@ Public NotInheritable Class SilaItemImportProfile
         End Get
     End Property
 
-    Public Overrides Sub ValidateRow(row As SilaImportRow, context As SilaImportHostContext)
+    Public Overrides Sub ValidateRow(row As SilaImportRow, context As VelratoImportHostContext)
         MyBase.ValidateRow(row, context)
         If row.GetText("ItemName").Length > 200 Then row.AddError("ItemName", "اسم الصنف لا يتجاوز 200 حرف.")
         If row.GetText("ItemCode").Length > 50 Then row.AddError("ItemCode", "كود الصنف يجب ألا يتجاوز 50 حرفاً.")
@@ -101,7 +101,7 @@ Public NotInheritable Class SilaItemImportProfile
         SilaImportNewItemSupport.ValidateItemData(row, context, EffectiveUnit(row, context))
     End Sub
 
-    Public Overrides Sub ValidateBatch(rows As IList(Of SilaImportRow), context As SilaImportHostContext)
+    Public Overrides Sub ValidateBatch(rows As IList(Of SilaImportRow), context As VelratoImportHostContext)
         SilaImportBatchRules.MarkDuplicates(rows, "ItemName", SilaImportBatchRules.TextKey("ItemName"), "اسم الصنف", True)
         SilaImportBatchRules.MarkDuplicates(rows, "ItemBarcode", SilaImportBatchRules.TextKey("ItemBarcode"), "الباركود", False)
         SilaImportBatchRules.MarkDuplicates(rows, "ItemCode", SilaImportBatchRules.TextKey("ItemCode"), "كود الصنف", False)
@@ -109,7 +109,7 @@ Public NotInheritable Class SilaItemImportProfile
         SilaImportNewItemSupport.MarkDuplicateBarcodes(rows)
     End Sub
 
-    Public Overrides Function ResolveLookups(rows As IList(Of SilaImportRow), context As SilaImportHostContext) As SilaImportLookupPreview
+    Public Overrides Function ResolveLookups(rows As IList(Of SilaImportRow), context As VelratoImportHostContext) As SilaImportLookupPreview
         Dim Preview As New SilaImportLookupPreview
         Using Connection As New SqlClient.SqlConnection(context.ConnectionString)
             Connection.Open()
@@ -153,7 +153,7 @@ Public NotInheritable Class SilaItemImportProfile
         ' Nothing is opened or written until the preview has been confirmed.
         Dim NeedsConfirmation As SilaImportSaveResult = SilaImportProfile.RequirePreviewConfirmation(request)
         If NeedsConfirmation IsNot Nothing Then Return NeedsConfirmation
-        Dim Context As SilaImportHostContext = request.Context
+        Dim Context As VelratoImportHostContext = request.Context
         ' فئات/أبعاد يجب أن تبقى كما عُرضت (لا تنشأ صامتاً عند الحفظ)
         Dim PreviewedKeys As New HashSet(Of String)(request.Preview.NewValues.Select(Function(V) V.Key), StringComparer.Ordinal)
         ' المحفوظ: السليم + ما به تحذيرات + أسطر التعديل (تحتاج خيار المستخدم)
@@ -172,7 +172,7 @@ Public NotInheritable Class SilaItemImportProfile
                     ' using only new-item rows. Any value that would now be created but was not in
                     ' the confirmed preview aborts the save. Values that were previewed but now
                     ' already exist are accepted.
-                    Dim TxHier As SilaItemCategoryHierarchySnapshot = SilaItemCategoryHierarchyService.Load(Connection, Transaction)
+                    Dim TxHier As VelratoItemCategoryHierarchySnapshot = SilaItemCategoryHierarchyService.Load(Connection, Transaction)
                     AddCategoryPreview(NewRows, New SilaItemCategoryPathResolver(TxHier), TxLookups)
                     AddDimensionPreview(NewRows, Connection, Transaction, TxLookups)
                     For Each CreatedValue As SilaImportNewValue In TxLookups.NewValues
@@ -203,7 +203,7 @@ Public NotInheritable Class SilaItemImportProfile
                         ' rows stay in the transaction.
                         Transaction.Save("SilaImportItem")
                         Dim StepError As String = ""
-                        Dim Saved As SilaItemCreationResult = Nothing
+                        Dim Saved As VelratoItemCreationResult = Nothing
                         Dim UpdatedNote As String = ""
                         Dim IsUpdateItem As Boolean = IsUpdateRow(Current)
                         Try
@@ -307,9 +307,9 @@ Public NotInheritable Class SilaItemImportProfile
 
     ' تعديل صنف موجود من صف استيراد: لا يُعدَّل إلا ما يحمله الصف من قيم.
     ' يعيد ملاحظات ما لم يتغير ليعرضها الملخص.
-    Private Shared Function UpdateExistingItem(row As SilaImportRow, context As SilaImportHostContext,
+    Private Shared Function UpdateExistingItem(row As SilaImportRow, context As VelratoImportHostContext,
                                                connection As SqlClient.SqlConnection, transaction As SqlClient.SqlTransaction,
-                                               resolver As SilaItemCategoryPathResolver, hierarchy As SilaItemCategoryHierarchySnapshot,
+                                               resolver As SilaItemCategoryPathResolver, hierarchy As VelratoItemCategoryHierarchySnapshot,
                                                currencies As Dictionary(Of String, Long)) As String
         Dim ExistingID As Long = row.GetResolvedId("ExistingItemID")
         Dim Notes As New List(Of String)
@@ -522,13 +522,13 @@ Public NotInheritable Class SilaItemImportProfile
     ''' Use the row's unit, otherwise the cleaned default unit from the context. The result is empty
     ''' when both are empty or the context is Nothing; ValidateRow rejects a barcode in that case.
     ''' </summary>
-    Friend Shared Function EffectiveUnit(row As SilaImportRow, context As SilaImportHostContext) As String
+    Friend Shared Function EffectiveUnit(row As SilaImportRow, context As VelratoImportHostContext) As String
         Dim Result As String = row.GetText("UnitName")
         If Result = "" AndAlso context IsNot Nothing Then Result = SilaImportTextNormalizer.Clean(context.DefaultUnitName)
         Return Result
     End Function
 
-    Private Shared Function BuildRequest(row As SilaImportRow, categoryID As Long, context As SilaImportHostContext, currencies As Dictionary(Of String, Long)) As SilaItemCreationRequest
+    Private Shared Function BuildRequest(row As SilaImportRow, categoryID As Long, context As VelratoImportHostContext, currencies As Dictionary(Of String, Long)) As VelratoItemCreationRequest
         ' A new item always starts with ItemMelsavel zero. The balance column in the sheet is listed
         ' as ignored.
         Dim Values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
@@ -546,7 +546,7 @@ Public NotInheritable Class SilaItemImportProfile
             {"ItemMelsavelLow", row.GetDecimal("ItemMelsavelLow", Decimal.Zero)},
             {"ItemNote", row.GetText("ItemNote")},
             {"ItemStopHaraka", 0}}
-        Dim Request As New SilaItemCreationRequest With {
+        Dim Request As New VelratoItemCreationRequest With {
             .ItemName = row.GetText("ItemName"),
             .ItemCode = row.GetText("ItemCode"),
             .ItemCategoryID = If(categoryID > 0, CType(categoryID, Long?), Nothing),
@@ -565,7 +565,7 @@ Public NotInheritable Class SilaItemImportProfile
     ' يحلّل فئة الصف، وعند نقص مسارها ينشئ الفئات الناقصة داخل المعاملة؛
     ' الفئات المنشأة تُحفظ في created لتُستعمل في الصفوف التالية.
     Friend Shared Function EnsureCategory(row As SilaImportRow, resolver As SilaItemCategoryPathResolver,
-                                          hierarchy As SilaItemCategoryHierarchySnapshot, created As Dictionary(Of String, Long),
+                                          hierarchy As VelratoItemCategoryHierarchySnapshot, created As Dictionary(Of String, Long),
                                           connection As SqlClient.SqlConnection, transaction As SqlClient.SqlTransaction,
                                           saveUser As Long, ByRef createdCount As Integer) As Long
         Dim Resolution As SilaCategoryPathResolution = resolver.Resolve(row.GetText("CategoryCode"), row.GetText("CategoryPath"))
@@ -585,10 +585,10 @@ Public NotInheritable Class SilaItemImportProfile
                 ' category once. The second row reuses the ID.
                 If Not created.TryGetValue(CreationKey, CategoryID) Then
                     ' الأب هو الفئة الموجودة أو آخر فئة أُنشئت في المسار.
-                    Dim CategoryData As New SilaItemCategoryLookup With {.CategoryID = 0, .CategoryName = Resolution.MissingSegments(Index),
+                    Dim CategoryData As New VelratoItemCategoryLookup With {.CategoryID = 0, .CategoryName = Resolution.MissingSegments(Index),
                                                                          .ParentCategoryID = If(ParentID > 0, CType(ParentID, Long?), Nothing),
                                                                          .SortOrder = NextSortOrder(connection, transaction, ParentID), .IsActive = True}
-                    Dim Result As SilaItemMasterSaveResult = SilaItemMasterDataService.SaveCategoryWithinTransaction(CategoryData, connection, transaction, saveUser)
+                    Dim Result As VelratoItemMasterSaveResult = SilaItemMasterDataService.SaveCategoryWithinTransaction(CategoryData, connection, transaction, saveUser)
                     If Not Result.IsSuccess Then Throw New InvalidOperationException("تعذر إنشاء الفئة «" & Resolution.MissingSegments(Index) & "»: " & Result.Message)
                     CategoryID = Result.EntityID
                     created.Add(CreationKey, CategoryID)

@@ -14,46 +14,46 @@ Public NotInheritable Class SilaItemJardMemoImportProfile
     ''' The item can be given by code, ID, barcode or name, and ValidateRow insists on at least
     ''' one of them.
     ''' </summary>
-    Private Shared ReadOnly BaseColumnList As IList(Of SilaImportColumnDefinition) =
-        New List(Of SilaImportColumnDefinition) From {
-            New SilaImportColumnDefinition("ItemCode", "كود الصنف", SilaImportColumnType.Text,
+    Private Shared ReadOnly BaseColumnList As IList(Of VelratoImportColumnDefinition) =
+        New List(Of VelratoImportColumnDefinition) From {
+            New VelratoImportColumnDefinition("ItemCode", "كود الصنف", SilaImportColumnType.Text,
                 False, "رمز الصنف", "Item Code"),
-            New SilaImportColumnDefinition("ItemID", "رقم الصنف", SilaImportColumnType.Integer,
+            New VelratoImportColumnDefinition("ItemID", "رقم الصنف", SilaImportColumnType.Integer,
                 False, "ItemID") With {.Width = 90},
-            New SilaImportColumnDefinition("ItemBarcode", "الباركود", SilaImportColumnType.Text,
+            New VelratoImportColumnDefinition("ItemBarcode", "الباركود", SilaImportColumnType.Text,
                 False, "رقم الباركود", "باركود", "Barcode"),
-            New SilaImportColumnDefinition("ItemName", "اسم الصنف", SilaImportColumnType.Text,
+            New VelratoImportColumnDefinition("ItemName", "اسم الصنف", SilaImportColumnType.Text,
                 False, "اسم المادة", "الصنف", "Item Name") With {.Width = 220, .FirstLineOnly = True},
-            New SilaImportColumnDefinition("UnitName", "الوحدة", SilaImportColumnType.Text,
+            New VelratoImportColumnDefinition("UnitName", "الوحدة", SilaImportColumnType.Text,
                 False, "اسم الوحدة", "DefultUnity"),
-            New SilaImportColumnDefinition("PhysicalQty", "الجرد", SilaImportColumnType.Decimal,
+            New VelratoImportColumnDefinition("PhysicalQty", "الجرد", SilaImportColumnType.Decimal,
                 True, "الكمية الفعلية", "كمية الجرد", "الكمية", "ItemJardKmia", "PhysicalKmia") _
                 With {.SummarySum = True},
-            New SilaImportColumnDefinition("SlahiaDate", "تاريخ الصلاحية", SilaImportColumnType.Date,
+            New VelratoImportColumnDefinition("SlahiaDate", "تاريخ الصلاحية", SilaImportColumnType.Date,
                 False, "الصلاحية", "Expiry"),
-            New SilaImportColumnDefinition("ItemCost", "سعر التكلفة", SilaImportColumnType.Decimal,
+            New VelratoImportColumnDefinition("ItemCost", "سعر التكلفة", SilaImportColumnType.Decimal,
                 False, "التكلفة", "Cost"),
-            New SilaImportColumnDefinition("Note", "ملاحظات", SilaImportColumnType.Text,
+            New VelratoImportColumnDefinition("Note", "ملاحظات", SilaImportColumnType.Text,
                 False, "ملاحظة"),
-            New SilaImportColumnDefinition("CategoryPath", "الفئة", SilaImportColumnType.Text,
+            New VelratoImportColumnDefinition("CategoryPath", "الفئة", SilaImportColumnType.Text,
                 False, "مسار الفئة", "المسار الكامل للفئة", "اسم الفئة", "Category", "Category Path", "Category Name", "CategoryName") _
                 With {.Width = 180}
         }
 
-    Private Shared ReadOnly ColumnList As IList(Of SilaImportColumnDefinition) = BuildColumns()
+    Private Shared ReadOnly ColumnList As IList(Of VelratoImportColumnDefinition) = BuildColumns()
 
     ''' <summary>
     ''' Order matters here: base columns come first, then the new-item data columns, then the
     ''' ignored "الرصيد" column. The base field names are passed in with the new-item columns so
     ''' those columns are built knowing which fields are already taken.
     ''' </summary>
-    Private Shared Function BuildColumns() As IList(Of SilaImportColumnDefinition)
-        Dim result As New List(Of SilaImportColumnDefinition)(BaseColumnList)
+    Private Shared Function BuildColumns() As IList(Of VelratoImportColumnDefinition)
+        Dim result As New List(Of VelratoImportColumnDefinition)(BaseColumnList)
         result.AddRange(SilaImportNewItemSupport.ItemDataColumns("بيانات الصنف",
                                            BaseColumnList.Select(Function(column) column.FieldName)))
         ' A balance column from an exported sheet is accepted but ignored, because a count
         ' holds only the physical quantity.
-        result.Add(SilaImportColumnDefinition.IgnoredColumn("ItemMelsavel", "الرصيد"))
+        result.Add(VelratoImportColumnDefinition.IgnoredColumn("ItemMelsavel", "الرصيد"))
         Return result
     End Function
 
@@ -69,13 +69,13 @@ Public NotInheritable Class SilaItemJardMemoImportProfile
         End Get
     End Property
 
-    Public Overrides ReadOnly Property Columns As IList(Of SilaImportColumnDefinition)
+    Public Overrides ReadOnly Property Columns As IList(Of VelratoImportColumnDefinition)
         Get
             Return ColumnList
         End Get
     End Property
 
-    Public Overrides Sub ValidateRow(row As SilaImportRow, context As SilaImportHostContext)
+    Public Overrides Sub ValidateRow(row As SilaImportRow, context As VelratoImportHostContext)
         MyBase.ValidateRow(row, context)
 
         ' Zero is allowed for quantity and cost; only negative values are rejected.
@@ -96,7 +96,7 @@ Public NotInheritable Class SilaItemJardMemoImportProfile
     End Sub
 
     Public Overrides Function ResolveLookups(rows As IList(Of SilaImportRow),
-                                             context As SilaImportHostContext) As SilaImportLookupPreview
+                                             context As VelratoImportHostContext) As SilaImportLookupPreview
 
         Dim preview As New SilaImportLookupPreview()
 
@@ -221,7 +221,7 @@ Public NotInheritable Class SilaItemJardMemoImportProfile
     End Function
 
     Private Shared Function NewItemPolicy(connection As SqlConnection,
-                                          context As SilaImportHostContext) As SilaImportNewItemPolicy
+                                          context As VelratoImportHostContext) As SilaImportNewItemPolicy
         Return New SilaImportNewItemPolicy() With {
             .CanCreateItems = context.CanCreateItems,
             .SheetScopeFiltered = SheetFiltered(connection, context.DocumentType_Sheet),

@@ -249,7 +249,7 @@ WHERE JardSessionLineID=@line_id"
     End Function
 
     Private Shared Function GetNextDocumentNo(con As SqlConnection, tx As SqlTransaction, documentType As Integer, fallbackId As Integer) As String
-        Dim allocated As String = SilaDocumentNumbering.TryAllocate(con, tx, documentType, Nothing)
+        Dim allocated As String = VelratoDocumentNumbering.TryAllocate(con, tx, documentType, Nothing)
         If allocated IsNot Nothing Then Return allocated
 
         ' Fallback when no number is allocated: take the newest DocumentNo of this type by
@@ -258,7 +258,7 @@ WHERE JardSessionLineID=@line_id"
         Using cmd As New SqlCommand("SELECT TOP(1) DocumentNo FROM dbo.TblFatora WITH (NOLOCK) WHERE DocumentType=@document_type ORDER BY FatoraID DESC", con, tx)
             cmd.Parameters.Add(New SqlParameter("@document_type", SqlDbType.Int) With {.Value = documentType})
             Dim last As String = Convert.ToString(cmd.ExecuteScalar(), Globalization.CultureInfo.InvariantCulture)
-            last = SilaDocumentNumbering.LastSkippingMarked(con, tx, documentType, last, 0)
+            last = VelratoDocumentNumbering.LastSkippingMarked(con, tx, documentType, last, 0)
             Dim progressiveSerial As String = GetNextSerial(last)
             If progressiveSerial <> "" Then Return progressiveSerial
         End Using
@@ -401,7 +401,7 @@ WHERE JardSessionLineID=@line_id"
 
                 ' Recompute Ajez/Zyada/Aljard from the stored book balance, the counted
                 ' physical and the fresh book balance.
-                Dim roll As SilaItemJardRollForwardResult = SilaInventoryCountCalculator.RollForward(
+                Dim roll As VelratoItemJardRollForwardResult = SilaInventoryCountCalculator.RollForward(
                     SafeDec(row("BookKmia")), SafeDec(row("KmiaJard")), newBook, SafeDec(row("ItemCost")))
 
                 AppendBatchedStatement(rollSql, rollParams, i, RecalculateLineSql,

@@ -415,8 +415,8 @@ WHERE JardSessionID=@session_id AND ISNULL(Del,0)=1",
         Public CountDate As Object
         Public CountTime As Object
         Public CountRevision As Long
-        Public Calculation As SilaInventoryCountResult
-        Public RollForward As SilaItemJardRollForwardResult
+        Public Calculation As VelratoInventoryCountResult
+        Public RollForward As VelratoItemJardRollForwardResult
         Public ItemFullName As String
     End Class
 

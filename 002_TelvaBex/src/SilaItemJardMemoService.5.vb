@@ -326,7 +326,7 @@ Partial Public NotInheritable Class SilaItemJardMemoService
             ' multiplies by zero.
             If unitFactor <= 0D Then unitFactor = 1D
 
-            Dim calculation As SilaInventoryCountResult =
+            Dim calculation As VelratoInventoryCountResult =
         SilaInventoryCountCalculator.Calculate(accountQty, request.PhysicalQty, unitFactor, itemCost)
 
             ' An undated expiry item with a nonzero book or physical quantity gets a warning. A
@@ -380,10 +380,10 @@ Partial Public NotInheritable Class SilaItemJardMemoService
 
             ' The calculation uses the snapshot bookKmia, not the current accountQty. RollForward
             ' then carries the gap between the snapshot and the current balance.
-            Dim calculationAtCount As SilaInventoryCountResult =
+            Dim calculationAtCount As VelratoInventoryCountResult =
         SilaInventoryCountCalculator.Calculate(bookKmia, request.PhysicalQty, unitFactor, itemCost)
 
-            Dim rollForwardValues As SilaItemJardRollForwardResult =
+            Dim rollForwardValues As VelratoItemJardRollForwardResult =
         SilaInventoryCountCalculator.RollForward(
             bookKmia,
             calculationAtCount.PhysicalBaseQuantity,

@@ -304,7 +304,7 @@ WHERE JardSessionLineID=@line_id"
 
         ' The argument order is counted book quantity, counted physical quantity, current book
         ' quantity, then unit cost.
-        Dim result As SilaItemJardRollForwardResult = SilaInventoryCountCalculator.RollForward(
+        Dim result As VelratoItemJardRollForwardResult = SilaInventoryCountCalculator.RollForward(
             SafeDec(line("BookKmia")),
             SafeDec(line("KmiaJard")),
             currentBook,

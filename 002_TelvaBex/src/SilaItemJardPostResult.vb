@@ -6,6 +6,6 @@ Public Class SilaItemJardPostResult
     Public Property FatoraID As Long
     Public Property DocumentNo As String
     Public Property QaidID As Long
-    Public Property Calculation As SilaInventoryCountResult
+    Public Property Calculation As VelratoInventoryCountResult
     Public Property WarningMessage As String
 End Class

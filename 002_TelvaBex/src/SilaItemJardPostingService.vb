@@ -592,7 +592,7 @@ UPDATE dbo.TblFatora SET QaidID=0,DocumentNo=@document_no,DocumentDate=@document
     End Function
 
     Private Shared Sub SaveMovement(con As SqlConnection, tx As SqlTransaction, request As SilaItemJardPostRequest, result As SilaItemJardPostResult)
-        Dim c As SilaInventoryCountResult = result.Calculation
+        Dim c As VelratoInventoryCountResult = result.Calculation
         InsertRow(con, tx, "TblFatoraHaraka", New Dictionary(Of String, Object) From {
             {"FatoraID", result.FatoraID}, {"DocumentType", request.SheetID}, {"TreeCostID", request.TreeCostID},
             {"ItemID", request.ItemID}, {"ItemName", request.ItemName}, {"UnitID", request.UnitID}, {"UnitKmia", c.UnitFactor},
@@ -634,7 +634,7 @@ UPDATE dbo.TblFatora SET QaidID=0,DocumentNo=@document_no,DocumentDate=@document
         If cls > 0 Then qaidValues("DocumentClassification") = cls
         Dim qaidId As Long = CLng(ToDecimal(InsertRow(con, tx, "TblQaidNo", qaidValues, "QaidID")))
 
-        Dim c As SilaInventoryCountResult = result.Calculation
+        Dim c As VelratoInventoryCountResult = result.Calculation
         ' For a shortage, the value goes in ma on the shortage account and in da on the store
         ' account. A surplus swaps the two, so both lines always carry the same amount on opposite
         ' sides.
@@ -924,14 +924,14 @@ WHERE mh.ItemID=@item_id AND mh.StoreID=@store_id AND ISNULL(mf.Del,0)<>1 AND IS
     Private Shared Function NextDocumentNo(con As SqlConnection, tx As SqlTransaction, sheetId As Long, fallbackId As Long) As String
         ' رقم العملية التالي وفق إعدادات سلسلة الأرقام؛ القيمة الاحتياطية تتبع طريقة الترقيم
         ' السابقة عند عدم وجود سلسلة أرقام للدفتر.
-        Dim numbered As String = SilaDocumentNumbering.TryAllocate(con, tx, sheetId, Nothing)
+        Dim numbered As String = VelratoDocumentNumbering.TryAllocate(con, tx, sheetId, Nothing)
         If numbered IsNot Nothing Then Return numbered
         ' تجاوز الأرقام المعلَّمة في السلسلة ثم الحساب بعد آخر رقم مستند
         Dim lastNo As String = Convert.ToString(Scalar(con, tx, "SELECT TOP(1) DocumentNo FROM dbo.TblFatora WITH (UPDLOCK,HOLDLOCK) WHERE DocumentType=@sheet_id ORDER BY FatoraID DESC",
             New SqlParameter("@sheet_id", SqlDbType.BigInt) With {.Value = sheetId}), CultureInfo.InvariantCulture).Trim()
         ' For example, "JR-0099" becomes "JR-0100" and "A12B" becomes "A13B". The digit width is
         ' kept as a minimum, so "999" becomes "1000".
-        lastNo = SilaDocumentNumbering.LastSkippingMarked(con, tx, sheetId, lastNo, 0L)
+        lastNo = VelratoDocumentNumbering.LastSkippingMarked(con, tx, sheetId, lastNo, 0L)
         Dim m As Match = Regex.Match(lastNo, "(\d+)(?!.*\d)")
         Dim value As Long
         If m.Success AndAlso Long.TryParse(m.Value, value) Then

@@ -42,12 +42,12 @@ Public NotInheritable Class SilaItemJardValueCorrectionService
     ''' Everything up to the commit runs in one serializable transaction, so the document is
     ''' rechecked, posted and logged together or not at all.
     ''' </summary>
-    Public Shared Function CreateCorrection(fatoraId As Long, documentType As Long) As SilaItemJardValueCorrectionResult
+    Public Shared Function CreateCorrection(fatoraId As Long, documentType As Long) As VelratoItemJardValueCorrectionResult
         If fatoraId <= 0 OrElse documentType <= 0 Then Throw New Exception("اختر مستند جرد مشتبهاً أولاً.")
         SilaItemJardMemoService.EnsureSchema()
         EnsurePermission(requireEnabled:=True)
 
-        Dim result As New SilaItemJardValueCorrectionResult With {.FatoraID = fatoraId, .DocumentType = documentType}
+        Dim result As New VelratoItemJardValueCorrectionResult With {.FatoraID = fatoraId, .DocumentType = documentType}
 
         Using con As New SqlConnection(ConnectionString())
             con.Open()

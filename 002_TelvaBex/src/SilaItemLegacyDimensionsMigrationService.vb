@@ -87,7 +87,7 @@ Public NotInheritable Class SilaItemLegacyDimensionsMigrationService
         Return ""
     End Function
 
-    Public Shared Function MigrateWithinTransaction(connection As SqlConnection, transaction As SqlTransaction, applicationVersion As String, appliedUser As Long) As SilaItemMasterMigrationResult
+    Public Shared Function MigrateWithinTransaction(connection As SqlConnection, transaction As SqlTransaction, applicationVersion As String, appliedUser As Long) As VelratoItemMasterMigrationResult
         ' Every step must share one transaction on this same connection.
         If transaction Is Nothing OrElse Not ReferenceEquals(transaction.Connection, connection) Then Throw New ArgumentException("ITEM_MIGRATION_TRANSACTION_REQUIRED")
         ' Makes a runtime error in any later statement roll back the whole transaction instead of
@@ -100,7 +100,7 @@ Public NotInheritable Class SilaItemLegacyDimensionsMigrationService
         If Scalar(connection, transaction, "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource=N'TelvaBex:InventoryItemTaxonomyV2',@LockMode=N'Exclusive',@LockOwner=N'Transaction',@LockTimeout=60000; SELECT @r;") < 0 Then Throw New InvalidOperationException("ITEM_MIGRATION_LOCK_FAILED")
         ' Re-checked after the lock is held, so a migrator that committed while this one waited is
         ' seen and the run is skipped.
-        If Not IsMigrationRequired(connection, transaction) Then Return New SilaItemMasterMigrationResult With {.Status = SilaItemMasterMigrationStatus.Skipped}
+        If Not IsMigrationRequired(connection, transaction) Then Return New VelratoItemMasterMigrationResult With {.Status = SilaItemMasterMigrationStatus.Skipped}
         ' Everything after this depends on TblItem and its ItemID.
         If Not HasTable(connection, transaction, "TblItem") OrElse Not HasColumn(connection, transaction, "TblItem", "ItemID") Then Throw New InvalidOperationException("ITEM_SCHEMA_TABLE_MISSING: TblItem.ItemID")
         ' Legacy data is imported only on a database with no earlier or current marker and no
@@ -147,7 +147,7 @@ Public NotInheritable Class SilaItemLegacyDimensionsMigrationService
         If failure <> "" Then Throw New InvalidOperationException(failure)
         If count <> Scalar(connection, transaction, "SELECT COUNT(*) FROM dbo.TblItem") Then Throw New InvalidOperationException("ITEM_MIGRATION_ITEM_COUNT_CHANGED")
         ' MigratedCount is 0 when only the schema changed.
-        Return New SilaItemMasterMigrationResult With {.Status = SilaItemMasterMigrationStatus.Migrated, .MigratedCount = If(importData, CInt(count), 0)}
+        Return New VelratoItemMasterMigrationResult With {.Status = SilaItemMasterMigrationStatus.Migrated, .MigratedCount = If(importData, CInt(count), 0)}
     End Function
 
     Private Shared Sub EnsureRuntimeStorage(connection As SqlConnection, transaction As SqlTransaction, user As Long, initializeCodes As Boolean)

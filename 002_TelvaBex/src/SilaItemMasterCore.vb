@@ -17,12 +17,12 @@ Public NotInheritable Class SilaItemMasterCore
         Return (If(value, "")).Trim()
     End Function
 
-    Public Shared Function ValidateItemCode(value As String) As SilaItemCodeValidationResult
+    Public Shared Function ValidateItemCode(value As String) As VelratoItemCodeValidationResult
         ' Length is checked after trimming, so surrounding spaces never count toward the limit.
         Dim trimmed As String = NormalizeItemCode(value)
-        If trimmed = "" Then Return SilaItemCodeValidationResult.Failure(SilaItemCodeValidationStatus.Required, trimmed, "ITEM_CODE_REQUIRED", 0L)
-        If trimmed.Length > MaximumItemCodeLength Then Return SilaItemCodeValidationResult.Failure(SilaItemCodeValidationStatus.TooLong, trimmed, "ITEM_CODE_TOO_LONG", 0L)
-        Return SilaItemCodeValidationResult.Success(trimmed)
+        If trimmed = "" Then Return VelratoItemCodeValidationResult.Failure(SilaItemCodeValidationStatus.Required, trimmed, "ITEM_CODE_REQUIRED", 0L)
+        If trimmed.Length > MaximumItemCodeLength Then Return VelratoItemCodeValidationResult.Failure(SilaItemCodeValidationStatus.TooLong, trimmed, "ITEM_CODE_TOO_LONG", 0L)
+        Return VelratoItemCodeValidationResult.Success(trimmed)
     End Function
 
     Public Shared Function FormatSeriesCode(prefix As String, nextNumber As Long, digitCount As Integer, suffix As String) As String

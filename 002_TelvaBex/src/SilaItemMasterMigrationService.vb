@@ -37,7 +37,7 @@ Partial Public NotInheritable Class SilaItemMasterMigrationService
                                                     transaction As SqlTransaction,
                                                     applicationVersion As String,
                                                     appliedUser As Long,
-                                                    backupPath As String) As SilaItemMasterMigrationResult
+                                                    backupPath As String) As VelratoItemMasterMigrationResult
         ValidateDatabaseContext(connection, transaction)
         AcquireMigrationLock(connection, transaction)
 
@@ -45,7 +45,7 @@ Partial Public NotInheritable Class SilaItemMasterMigrationService
         ' lock sees a migration another session has already committed and skips. The taxonomy
         ' step at the end of both paths is what makes this return false afterwards.
         If Not SilaItemTaxonomyMigrationService.IsMigrationRequired(connection, transaction) Then
-            Return New SilaItemMasterMigrationResult() With {
+            Return New VelratoItemMasterMigrationResult() With {
                 .Status = SilaItemMasterMigrationStatus.Skipped,
                 .SkippedCount = ToInteger(ExecuteScalar(connection, transaction, "SELECT COUNT(*) FROM dbo.TblItem")),
                 .Message = "ITEM_TAXONOMY_MIGRATION_ALREADY_APPLIED"
@@ -155,7 +155,7 @@ Partial Public NotInheritable Class SilaItemMasterMigrationService
         ' back the marker and all conversion work with it.
         SilaItemTaxonomyMigrationService.MigrateWithinTransaction(connection, transaction, applicationVersion, appliedUser)
 
-        Dim result As New SilaItemMasterMigrationResult() With {
+        Dim result As New VelratoItemMasterMigrationResult() With {
             .Status = SilaItemMasterMigrationStatus.Migrated,
             .MigratedCount = expectedItemCount,
             .Message = "ITEM_MASTER_MIGRATION_COMPLETED"
@@ -197,13 +197,13 @@ SELECT @LockResult;"))
         End If
     End Sub
 
-    Private Shared Function AlreadyAppliedResult(connection As SqlConnection, transaction As SqlTransaction) As SilaItemMasterMigrationResult
+    Private Shared Function AlreadyAppliedResult(connection As SqlConnection, transaction As SqlTransaction) As VelratoItemMasterMigrationResult
         Dim itemCount As Integer
         Using command As New SqlCommand("SELECT ItemCount FROM dbo.TblSchemaMigration WHERE MigrationKey=@MigrationKey", connection, transaction)
             command.Parameters.Add("@MigrationKey", SqlDbType.NVarChar, 100).Value = MigrationKey
             itemCount = ToInteger(command.ExecuteScalar())
         End Using
-        Return New SilaItemMasterMigrationResult() With {
+        Return New VelratoItemMasterMigrationResult() With {
             .Status = SilaItemMasterMigrationStatus.Skipped,
             .SkippedCount = itemCount,
             .Message = "ITEM_MASTER_MIGRATION_ALREADY_APPLIED"
@@ -214,7 +214,7 @@ SELECT @LockResult;"))
                                                                transaction As SqlTransaction,
                                                                applicationVersion As String,
                                                                appliedUser As Long,
-                                                               backupPath As String) As SilaItemMasterMigrationResult
+                                                               backupPath As String) As VelratoItemMasterMigrationResult
         EnsureMasterTables(connection, transaction, True)
         EnsureProtectedMasterRows(connection, transaction, appliedUser)
         EnsureItemColumns(connection, transaction, True)
@@ -256,7 +256,7 @@ SELECT @LockResult;"))
 
         SilaItemTaxonomyMigrationService.MigrateWithinTransaction(connection, transaction, applicationVersion, appliedUser)
 
-        Return New SilaItemMasterMigrationResult() With {
+        Return New VelratoItemMasterMigrationResult() With {
             .Status = SilaItemMasterMigrationStatus.Migrated,
             .MigratedCount = expectedItemCount,
             .Message = "ITEM_MASTER_MIGRATION_SCHEMA_REPAIRED"

@@ -274,14 +274,14 @@ Friend NotInheritable Class SilaStockMutationSql
         End Try
     End Sub
 
-    Public Shared Sub PublishHistory(connectionString As String, entry As SilaUserHistoryBatchEntry)
+    Public Shared Sub PublishHistory(connectionString As String, entry As VelratoUserHistoryBatchEntry)
         Try
             ' The task is not awaited, and every exception inside it is swallowed.
             Task.Run(Sub()
                          Dim db As New SilaDataAccess()
                          Try
                              db.SQLconn.ConnectionString = connectionString
-                             db.AddUserHistoryRows(New SilaUserHistoryBatchEntry() {entry})
+                             db.AddUserHistoryRows(New VelratoUserHistoryBatchEntry() {entry})
                          Catch
                          Finally
                              db.SQLconn.Dispose()

@@ -10,7 +10,7 @@ Public NotInheritable Class SilaItemResolver
     Private Sub New()
     End Sub
 
-    Public Shared Function Resolve(itemRef As SilaEntityRef, Optional logContext As SilaAiLogContext = Nothing) As SilaEntityResolutionResult
+    Public Shared Function Resolve(itemRef As VelratoEntityRef, Optional logContext As SilaAiLogContext = Nothing) As SilaEntityResolutionResult
         Dim sourceText As String = GetSourceText(itemRef)
         ' The result is built before the empty check, so blank input still returns a result
         ' carrying the source text, with nothing resolved or suggested.
@@ -27,7 +27,7 @@ Public NotInheritable Class SilaItemResolver
         Dim normalizedDigits As String = SilaCanonicalTerms.NormalizeDigitsToWestern(normalizedInput).Trim()
 
         Dim identifierRows As DataTable = SearchByCode(normalizedInput)
-        Dim historicalEntityForId As SilaEntityRef = Nothing
+        Dim historicalEntityForId As VelratoEntityRef = Nothing
         Dim itemIdNum As Integer = 0
         ' Only a positive whole number is tried as an item number.
         If Integer.TryParse(normalizedDigits, itemIdNum) AndAlso itemIdNum > 0 Then
@@ -94,7 +94,7 @@ Public NotInheritable Class SilaItemResolver
         ' and the search continues with names.
         Dim aliasItemId As Integer = SilaAiItemAliases.Lookup(normalizedInput)
         If aliasItemId > 0 Then
-            Dim aliasEntity As SilaEntityRef = LookupById(aliasItemId)
+            Dim aliasEntity As VelratoEntityRef = LookupById(aliasItemId)
             If aliasEntity IsNot Nothing Then
                 result.ResolvedEntity = aliasEntity
                 Return result
@@ -163,7 +163,7 @@ Public NotInheritable Class SilaItemResolver
         Return result
     End Function
 
-    Public Shared Function LookupById(itemId As Integer) As SilaEntityRef
+    Public Shared Function LookupById(itemId As Integer) As VelratoEntityRef
         If itemId <= 0 Then Return Nothing
 
         ' The soft-delete and standard item filters apply, so a deleted or filtered item number
@@ -186,14 +186,14 @@ Public NotInheritable Class SilaItemResolver
         Return BuildEntity(dt.Rows(0), "picked")
     End Function
 
-    Private Shared Sub AddIdentifierSuggestion(options As List(Of SilaSuggestionOption), entity As SilaEntityRef)
+    Private Shared Sub AddIdentifierSuggestion(options As List(Of VelratoSuggestionOption), entity As VelratoEntityRef)
         If options Is Nothing OrElse entity Is Nothing Then Return
 
         For Each existing In options
             If existing.EntityId = entity.Id Then Return
         Next
 
-        options.Add(New SilaSuggestionOption With {
+        options.Add(New VelratoSuggestionOption With {
             .EntityType = "item",
             .EntityId = entity.Id.Value,
             .Label = entity.Name,
@@ -383,8 +383,8 @@ Public NotInheritable Class SilaItemResolver
     ''' All queries in this class select ItemCode. The fallback from Code to ItemID applies only to
     ''' tables without that column.
     ''' </summary>
-    Private Shared Function BuildEntity(row As DataRow, matchMode As String) As SilaEntityRef
-        Return New SilaEntityRef("item") With {
+    Private Shared Function BuildEntity(row As DataRow, matchMode As String) As VelratoEntityRef
+        Return New VelratoEntityRef("item") With {
             .Id = Convert.ToInt32(row("ItemID")),
             .Name = Convert.ToString(row("ItemName")).Trim(),
             .Text = Convert.ToString(row("ItemName")).Trim(),
@@ -396,15 +396,15 @@ Public NotInheritable Class SilaItemResolver
         }
     End Function
 
-    Private Shared Function BuildOptions(dt As DataTable, matchMode As String, baseScore As Decimal) As List(Of SilaSuggestionOption)
-        Dim options As New List(Of SilaSuggestionOption)()
+    Private Shared Function BuildOptions(dt As DataTable, matchMode As String, baseScore As Decimal) As List(Of VelratoSuggestionOption)
+        Dim options As New List(Of VelratoSuggestionOption)()
         For Each row As DataRow In dt.Rows
             Dim code As String = If(row.Table.Columns.Contains("ItemCode"),
                 Convert.ToString(row("ItemCode")).Trim(),
                 "")
             ' The item ID is shown when the code is blank, so every option has a secondary label.
             Dim secondaryLabel As String = If(code <> "", code, Convert.ToString(row("ItemID")).Trim())
-            options.Add(New SilaSuggestionOption With {
+            options.Add(New VelratoSuggestionOption With {
                 .EntityType = "item",
                 .EntityId = Convert.ToInt32(row("ItemID")),
                 .Label = Convert.ToString(row("ItemName")).Trim(),
@@ -416,8 +416,8 @@ Public NotInheritable Class SilaItemResolver
         Return options
     End Function
 
-    Private Shared Function BuildOptionsWithScores(dt As DataTable, matchMode As String) As List(Of SilaSuggestionOption)
-        Dim options As New List(Of SilaSuggestionOption)()
+    Private Shared Function BuildOptionsWithScores(dt As DataTable, matchMode As String) As List(Of VelratoSuggestionOption)
+        Dim options As New List(Of VelratoSuggestionOption)()
         For Each row As DataRow In dt.Rows
             Dim score As Decimal = 0.65D
             ' Rows below 0.35 are dropped, and kept scores are clamped to 0.35–0.95. A raw 1.14 is
@@ -428,7 +428,7 @@ Public NotInheritable Class SilaItemResolver
                 Convert.ToString(row("ItemCode")).Trim(),
                 "")
             Dim secondaryLabel As String = If(code <> "", code, Convert.ToString(row("ItemID")).Trim())
-            options.Add(New SilaSuggestionOption With {
+            options.Add(New VelratoSuggestionOption With {
                 .EntityType = "item",
                 .EntityId = Convert.ToInt32(row("ItemID")),
                 .Label = Convert.ToString(row("ItemName")).Trim(),
@@ -444,7 +444,7 @@ Public NotInheritable Class SilaItemResolver
     ''' Text is preferred, then Name, then Code. Whitespace-only values are skipped. The chosen
     ''' value is returned untrimmed, and Resolve trims it.
     ''' </summary>
-    Private Shared Function GetSourceText(itemRef As SilaEntityRef) As String
+    Private Shared Function GetSourceText(itemRef As VelratoEntityRef) As String
         If itemRef Is Nothing Then Return ""
         If Not String.IsNullOrWhiteSpace(itemRef.Text) Then Return itemRef.Text
         If Not String.IsNullOrWhiteSpace(itemRef.Name) Then Return itemRef.Name

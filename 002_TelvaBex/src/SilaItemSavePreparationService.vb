@@ -40,7 +40,7 @@ Using connection = New SqlConnection(RequireConnectionString(connectionString))
     End Using
 End Using
 End Function
-Public Shared Function ValidateManualCode(ByVal code As String, ByVal itemId As Long?, ByVal connectionString As String) As SilaItemCodeValidationResult
+Public Shared Function ValidateManualCode(ByVal code As String, ByVal itemId As Long?, ByVal connectionString As String) As VelratoItemCodeValidationResult
 Using connection = New SqlConnection(RequireConnectionString(connectionString))
     connection.Open()
     Using transaction = connection.BeginTransaction(IsolationLevel.ReadCommitted)
@@ -70,24 +70,24 @@ Using connection = New SqlConnection(RequireConnectionString(connectionString))
 End Using
 End Function
 Public Shared Function ValidateItemSelection(ByVal categoryId As Long?, ByVal connectionString As String,
-                                            Optional ByVal originalCategoryId As Long? = Nothing) As SilaItemSelectionValidationResult
+                                            Optional ByVal originalCategoryId As Long? = Nothing) As VelratoItemSelectionValidationResult
 ' A missing or non-positive category id passes without a database read.
-If Not categoryId.HasValue OrElse categoryId.Value <= 0 Then Return SilaItemSelectionValidationResult.Success()
+If Not categoryId.HasValue OrElse categoryId.Value <= 0 Then Return VelratoItemSelectionValidationResult.Success()
 Using connection = New SqlConnection(RequireConnectionString(connectionString))
     connection.Open()
     Using transaction = connection.BeginTransaction(IsolationLevel.ReadCommitted)
         Try
             Dim categoryState = ReadRowState(connection, transaction, "TblItemCategory", "CategoryID", categoryId.Value)
             Dim categoryMatchesOriginal = categoryState.Exists AndAlso SelectedMatchesOriginal(categoryId, originalCategoryId)
-            Dim result As SilaItemSelectionValidationResult
+            Dim result As VelratoItemSelectionValidationResult
             ' AndAlso binds tighter than OrElse, so a missing category always fails, while an
             ' inactive one passes only if it is unchanged from the original.
             If Not categoryState.Exists OrElse Not categoryState.IsActive AndAlso Not categoryMatchesOriginal Then
-                result = SilaItemSelectionValidationResult.Failure(
+                result = VelratoItemSelectionValidationResult.Failure(
                     SilaItemSelectionValidationStatus.CategoryInactive,
                     "ITEM_CATEGORY_REQUIRED_OR_INACTIVE")
             Else
-                result = SilaItemSelectionValidationResult.Success()
+                result = VelratoItemSelectionValidationResult.Success()
             End If
             transaction.Commit()
             Return result

@@ -22,7 +22,7 @@ Public NotInheritable Class SilaItemShortcutService
     Private Shared ReadOnly ReadyConnectionStrings As New HashSet(Of String)(StringComparer.Ordinal)
 
     Private Shared ReadOnly CacheLock As New Object()
-    Private Shared ReadOnly SetCache As New Dictionary(Of String, SilaItemShortcutSet)(StringComparer.Ordinal)
+    Private Shared ReadOnly SetCache As New Dictionary(Of String, VelratoItemShortcutSet)(StringComparer.Ordinal)
 
     ''' <summary>
     ''' All members are shared, so the class is never instantiated.
@@ -94,7 +94,7 @@ Public NotInheritable Class SilaItemShortcutService
 
 #Region "Read model"
 
-    Private Shared Sub BuildSet(result As SilaItemShortcutSet, pagesTable As DataTable, buttonsTable As DataTable, sheetId As Long)
+    Private Shared Sub BuildSet(result As VelratoItemShortcutSet, pagesTable As DataTable, buttonsTable As DataTable, sheetId As Long)
         Dim sheetPages As New List(Of SilaItemShortcutPage)()
         Dim companyPages As New List(Of SilaItemShortcutPage)()
         For Each row As DataRow In pagesTable.Rows
@@ -124,7 +124,7 @@ Public NotInheritable Class SilaItemShortcutService
         ' ToDictionary requires IDNumber to be unique among the chosen pages.
         Dim pagesById = result.Pages.ToDictionary(Function(page) page.IDNumber)
         For Each row As DataRow In buttonsTable.Rows
-            Dim button As New SilaItemShortcutButton() With {
+            Dim button As New VelratoItemShortcutButton() With {
                 .IDNumber = Convert.ToInt64(row("IDNumber"), CultureInfo.InvariantCulture),
                 .PageID = Convert.ToInt64(row("PageID"), CultureInfo.InvariantCulture),
                 .ItemID = Convert.ToInt64(row("ItemID"), CultureInfo.InvariantCulture),
@@ -208,17 +208,17 @@ Public NotInheritable Class SilaItemShortcutService
     ''' company-wide pages when the sheet has none). The schema probe and the dataset fetch run off the
     ''' UI thread; callers marshal results to the UI.
     ''' </summary>
-    Public Shared Async Function LoadSetAsync(sheetId As Long) As Task(Of SilaItemShortcutSet)
+    Public Shared Async Function LoadSetAsync(sheetId As Long) As Task(Of VelratoItemShortcutSet)
         Dim connectionString = CurrentConnectionString()
         Dim setKey = CacheKey(connectionString, sheetId)
         SyncLock CacheLock
-            Dim cached As SilaItemShortcutSet = Nothing
+            Dim cached As VelratoItemShortcutSet = Nothing
             ' The cached instance itself is returned, so callers loading the same key share
             ' one object until Invalidate.
             If SetCache.TryGetValue(setKey, cached) Then Return cached
         End SyncLock
 
-        Dim result As New SilaItemShortcutSet() With {.SheetID = sheetId}
+        Dim result As New VelratoItemShortcutSet() With {.SheetID = sheetId}
         ' When the schema is not ready, an empty set with SchemaReady False is returned and
         ' nothing is cached, so the next call checks again.
         result.SchemaReady = Await Task.Run(Function() IsReady())
@@ -295,13 +295,13 @@ Public NotInheritable Class SilaItemShortcutService
     ''' when missing) and adds the category items ordered by name, skipping items already on the page.
     ''' Repeating the action adds nothing new. Creation is atomic.
     ''' </summary>
-    Public Shared Function CreatePagesFromCategories(connectionString As String, sheetId As Long?, categoryIds As IEnumerable(Of Long), user As Long) As SilaItemShortcutCategoryPagesResult
+    Public Shared Function CreatePagesFromCategories(connectionString As String, sheetId As Long?, categoryIds As IEnumerable(Of Long), user As Long) As VelratoItemShortcutCategoryPagesResult
         ' Categories are processed in ascending ID order and all in one transaction, so a
         ' failure on any category rolls back every page and button created before it.
         Dim categories = (If(categoryIds, Enumerable.Empty(Of Long)())).Where(Function(id) id > 0L).Distinct().OrderBy(Function(id) id).ToArray()
         If categories.Length = 0 Then Throw New ArgumentException("اختر فئة واحدة على الأقل.")
 
-        Dim result As New SilaItemShortcutCategoryPagesResult()
+        Dim result As New VelratoItemShortcutCategoryPagesResult()
         Using connection As New SqlConnection(connectionString)
             connection.Open()
             Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)

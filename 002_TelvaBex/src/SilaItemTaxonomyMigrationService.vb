@@ -31,14 +31,14 @@ Public NotInheritable Class SilaItemTaxonomyMigrationService
     ''' or rolls back.
     ''' </summary>
     Public Shared Function MigrateWithinTransaction(connection As SqlConnection, transaction As SqlTransaction,
-                                                    applicationVersion As String, appliedUser As Long) As SilaItemMasterMigrationResult
+                                                    applicationVersion As String, appliedUser As Long) As VelratoItemMasterMigrationResult
         ValidateContext(connection, transaction)
         AcquireLock(connection, transaction)
 
         ' This is checked only after the lock is held. A caller that waited behind a finished run
         ' therefore gets Skipped instead of running the migration a second time.
         If HasFinalSchema(connection, transaction) Then
-            Return New SilaItemMasterMigrationResult With {
+            Return New VelratoItemMasterMigrationResult With {
                 .Status = SilaItemMasterMigrationStatus.Skipped,
                 .SkippedCount = ScalarInt(connection, transaction, "SELECT COUNT(*) FROM dbo.TblItem"),
                 .Message = "ITEM_TAXONOMY_MIGRATION_ALREADY_APPLIED"}
@@ -71,7 +71,7 @@ Public NotInheritable Class SilaItemTaxonomyMigrationService
         ValidateFinalState(connection, transaction, originalItemCount)
         WriteMarker(connection, transaction, applicationVersion, appliedUser, originalItemCount)
 
-        Return New SilaItemMasterMigrationResult With {
+        Return New VelratoItemMasterMigrationResult With {
             .Status = SilaItemMasterMigrationStatus.Migrated,
             .MigratedCount = originalItemCount,
             .Message = "ITEM_TAXONOMY_MIGRATION_COMPLETED"}
@@ -229,7 +229,7 @@ Public NotInheritable Class SilaItemTaxonomyMigrationService
         Loop
     End Function
 
-    Private Shared Sub SaveItemAuditAndAssignments(connection As SqlConnection, transaction As SqlTransaction, rows As DataTable, hierarchy As SilaItemCategoryHierarchySnapshot, appliedUser As Long)
+    Private Shared Sub SaveItemAuditAndAssignments(connection As SqlConnection, transaction As SqlTransaction, rows As DataTable, hierarchy As VelratoItemCategoryHierarchySnapshot, appliedUser As Long)
         For Each row As DataRow In rows.Rows
             Dim itemID = Convert.ToInt64(row("ItemID"), CultureInfo.InvariantCulture)
             Dim groupName = Normalize(ReadColumn(row, "LegacyGroupName"))
@@ -258,7 +258,7 @@ Public NotInheritable Class SilaItemTaxonomyMigrationService
         Next
     End Sub
 
-    Private Shared Sub ConvertSheetRestrictions(connection As SqlConnection, transaction As SqlTransaction, rows As DataTable, hierarchy As SilaItemCategoryHierarchySnapshot)
+    Private Shared Sub ConvertSheetRestrictions(connection As SqlConnection, transaction As SqlTransaction, rows As DataTable, hierarchy As VelratoItemCategoryHierarchySnapshot)
         If Not TableExists(connection, transaction, "TblItemCategoryAndSheet") Then
             Execute(connection, transaction, "CREATE TABLE dbo.TblItemCategoryAndSheet(SheetID bigint NOT NULL,ItemCategoryID bigint NOT NULL,CONSTRAINT PK_TblItemCategoryAndSheet PRIMARY KEY(SheetID,ItemCategoryID))")
         End If
@@ -277,7 +277,7 @@ Public NotInheritable Class SilaItemTaxonomyMigrationService
         Next
     End Sub
 
-    Private Shared Sub ConvertMemoHistory(connection As SqlConnection, transaction As SqlTransaction, rows As DataTable, hierarchy As SilaItemCategoryHierarchySnapshot)
+    Private Shared Sub ConvertMemoHistory(connection As SqlConnection, transaction As SqlTransaction, rows As DataTable, hierarchy As VelratoItemCategoryHierarchySnapshot)
         If Not TableExists(connection, transaction, "TblItemJardMemoLine") Then Return
         If Not ColumnExists(connection, transaction, "TblItemJardMemoLine", "ItemCategoryID") Then Execute(connection, transaction, "ALTER TABLE dbo.TblItemJardMemoLine ADD ItemCategoryID bigint NULL")
         Dim memoKeyColumn = CStr(If(rows.ExtendedProperties.ContainsKey("MemoKeyColumn"), rows.ExtendedProperties("MemoKeyColumn"), "JardSessionLineID"))
@@ -317,7 +317,7 @@ Public NotInheritable Class SilaItemTaxonomyMigrationService
     ''' "Drills" give "Tools / Drills". A classification with no group resolves to a root category
     ''' of that name, as created in EnsureAllMappedCategories.
     ''' </summary>
-    Private Shared Function ResolveLegacyCategory(hierarchy As SilaItemCategoryHierarchySnapshot, groupName As String, classificationName As String) As Long
+    Private Shared Function ResolveLegacyCategory(hierarchy As VelratoItemCategoryHierarchySnapshot, groupName As String, classificationName As String) As Long
         Dim fullPath As String
         If groupName = "" AndAlso classificationName <> "" Then
             fullPath = classificationName

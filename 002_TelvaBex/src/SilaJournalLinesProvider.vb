@@ -38,7 +38,7 @@ Friend NotInheritable Class SilaJournalLinesProvider
     ''' Amount measures appear only with amount rights and allow sum only. Base and document
     ''' currency stay in separate columns.
     ''' </summary>
-    Public Overrides Function Describe(ByVal ctx As SilaReportStudioContext) As SilaReportDatasetMetadata
+    Public Overrides Function Describe(ByVal ctx As VelratoReportStudioContext) As SilaReportDatasetMetadata
         Dim metadata As New SilaReportDatasetMetadata() With {
             .DatasetId = Id,
             .Title = "سطور القيود",
@@ -77,7 +77,7 @@ Friend NotInheritable Class SilaJournalLinesProvider
         Return metadata
     End Function
 
-    Public Overrides Function Load(ByVal ctx As SilaReportStudioContext, ByVal definition As SilaReportDefinition, ByVal resolvedPeriod As KeyValuePair(Of Date, Date), ByVal token As CancellationToken, ByVal errors As List(Of String)) As SilaReportProviderResult
+    Public Overrides Function Load(ByVal ctx As VelratoReportStudioContext, ByVal definition As VelratoReportDefinition, ByVal resolvedPeriod As KeyValuePair(Of Date, Date), ByVal token As CancellationToken, ByVal errors As List(Of String)) As SilaReportProviderResult
         ' The right is checked before parameters are parsed, so a denied user gets Denied, not
         ' Invalid.
         If Not ctx.ReportAllowed(ReportFlag) Then Return SilaReportProviderResult.Failed(SilaReportProviderState.Denied, "لا تملك صلاحية تقرير الحركة اليومية.")
@@ -87,14 +87,14 @@ Friend NotInheritable Class SilaJournalLinesProvider
             dtFrom = resolvedPeriod.Key
             dtTo = resolvedPeriod.Value
         Else
-            dtFrom = SilaReportDefinition.StrictDate(definition.Params, "date_from", errors)
-            dtTo = SilaReportDefinition.StrictDate(definition.Params, "date_to", errors)
+            dtFrom = VelratoReportDefinition.StrictDate(definition.Params, "date_from", errors)
+            dtTo = VelratoReportDefinition.StrictDate(definition.Params, "date_to", errors)
         End If
         ' All three ids are parsed strictly into one error list. For account and cost center,
         ' 0 or a negative value means no filter.
-        Dim accountId = SilaReportDefinition.StrictLong(definition.Params, "account_tree_id", errors)
-        Dim branchId = SilaReportDefinition.StrictLong(definition.Params, "branch_id", errors)
-        Dim centerId = SilaReportDefinition.StrictLong(definition.Params, "cost_center_id", errors)
+        Dim accountId = VelratoReportDefinition.StrictLong(definition.Params, "account_tree_id", errors)
+        Dim branchId = VelratoReportDefinition.StrictLong(definition.Params, "branch_id", errors)
+        Dim centerId = VelratoReportDefinition.StrictLong(definition.Params, "cost_center_id", errors)
         If errors.Count > 0 Then Return SilaReportProviderResult.Failed(SilaReportProviderState.Invalid, String.Join(" | ", errors))
         Dim query As New StringBuilder()
         query.Append("SELECT b.QaidID AS qaid_id, CONVERT(varchar(10),a.DocumentDate,23) AS document_date, ")

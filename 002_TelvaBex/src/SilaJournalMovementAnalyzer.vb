@@ -131,7 +131,7 @@ WHERE " & String.Join(" AND ", where.ToArray())
             Return New SilaAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = "أحتاج تحديد الحساب للتحليل. مثال: حلل حركة حساب الخزينة الرئيسية شهر 4."}
         End If
 
-        Dim resolution = SilaTreeResolver.Resolve(New SilaEntityRef("account") With {.Text = accountText}, "account", logContext)
+        Dim resolution = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = accountText}, "account", logContext)
         If resolution Is Nothing OrElse Not resolution.IsResolved Then
             Return New SilaAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = BuildAccountNotResolvedMessage(accountText, resolution)}
         End If

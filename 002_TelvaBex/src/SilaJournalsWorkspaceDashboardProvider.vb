@@ -25,11 +25,11 @@ Public NotInheritable Class SilaJournalsWorkspaceDashboardProvider
         Return SilaJournalsWorkspaceDataService.LoadAllowedSheetsAsync(cancellationToken)
     End Function
 
-    Public Function LoadAnalyticsAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceDashboardSnapshot) Implements ISilaWorkspaceDashboardProvider.LoadAnalyticsAsync
+    Public Function LoadAnalyticsAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot) Implements ISilaWorkspaceDashboardProvider.LoadAnalyticsAsync
         Return SilaJournalsWorkspaceDataService.LoadAnalyticsAsync(context, cancellationToken)
     End Function
 
-    Public Function LoadMovementPageAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage) Implements ISilaWorkspaceDashboardProvider.LoadMovementPageAsync
+    Public Function LoadMovementPageAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage) Implements ISilaWorkspaceDashboardProvider.LoadMovementPageAsync
         Return SilaJournalsWorkspaceDataService.LoadMovementPageAsync(context, cancellationToken)
     End Function
 End Class

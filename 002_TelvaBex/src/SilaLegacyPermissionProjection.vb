@@ -33,7 +33,7 @@ Public NotInheritable Class SilaLegacyPermissionProjection
         Dim subject = SilaPermissionSubject.ForUser(userNo, row, snapshot)
         Dim projected = New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
 
-        For Each definition In SilaPermissionCatalog.All.Where(Function(item As SilaPermissionDefinition) item.LegacyFields.Length > 0)
+        For Each definition In SilaPermissionCatalog.All.Where(Function(item As VelratoPermissionDefinition) item.LegacyFields.Length > 0)
             Dim reason = String.Empty
             Dim granted = SilaPermissionEvaluator.UserGrantFor(subject, definition, True, reason)
             For Each legacyField In definition.LegacyFields

@@ -11,10 +11,10 @@ Public Class SilaLicenseRefreshResult
     ''' <summary>
     ''' Builds a result from a status and an optional authority decision. LicenseWork is left unset.
     ''' </summary>
-    Public Shared Function FromStatus(status As SilaLicenseRefreshStatus, Optional message As String = "", Optional moduleChanged As Boolean = False, Optional authorityDecision As SilaLicenseAuthorityDecision = Nothing) As SilaLicenseRefreshResult
+    Public Shared Function FromStatus(status As SilaLicenseRefreshStatus, Optional message As String = "", Optional moduleChanged As Boolean = False, Optional authorityDecision As VelratoLicenseAuthorityDecision = Nothing) As SilaLicenseRefreshResult
         ' A missing decision becomes Inconclusive with an empty result code and no stop scope, so
         ' an absent decision reads the same as a freshly constructed result.
-        Dim safeDecision = If(authorityDecision, New SilaLicenseAuthorityDecision() With {.Kind = SilaLicenseAuthorityKind.Inconclusive, .ResultCode = String.Empty, .StopScope = SilaLicenseStopScope.None})
+        Dim safeDecision = If(authorityDecision, New VelratoLicenseAuthorityDecision() With {.Kind = SilaLicenseAuthorityKind.Inconclusive, .ResultCode = String.Empty, .StopScope = SilaLicenseStopScope.None})
         Return New SilaLicenseRefreshResult() With {
             .Status = status,
             .Message = message,

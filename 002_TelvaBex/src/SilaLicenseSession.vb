@@ -5,12 +5,12 @@ Public NotInheritable Class SilaLicenseSession
     ''' </summary>
     Public ReadOnly Gate As New Object
     Private ReadOnly _factory As Func(Of SilaGroupedCoordinator)
-    Private ReadOnly _read As Func(Of String, String, SilaCompanyStartupIdentity)
-    Private ReadOnly _capture As Func(Of String, String, SilaCompanyBusinessIdentity)
-    Private ReadOnly _associate As Func(Of String, String, Guid, Guid, Guid, SilaCompanyBusinessIdentity)
-    Private ReadOnly _rebind As Func(Of String, String, Guid, Guid, Guid, SilaCompanyBusinessIdentity)
-    Private ReadOnly _transport As Func(Of SilaGroupedRequest, String, Integer, SilaGroupedResponse)
-    Private ReadOnly _publish As Action(Of SilaLicenseWork, SilaGroupedStateResult)
+    Private ReadOnly _read As Func(Of String, String, VelratoCompanyStartupIdentity)
+    Private ReadOnly _capture As Func(Of String, String, VelratoCompanyBusinessIdentity)
+    Private ReadOnly _associate As Func(Of String, String, Guid, Guid, Guid, VelratoCompanyBusinessIdentity)
+    Private ReadOnly _rebind As Func(Of String, String, Guid, Guid, Guid, VelratoCompanyBusinessIdentity)
+    Private ReadOnly _transport As Func(Of VelratoGroupedRequest, String, Integer, VelratoGroupedResponse)
+    Private ReadOnly _publish As Action(Of SilaLicenseWork, VelratoGroupedStateResult)
     Private ReadOnly _app As Func(Of String)
     Private _coordinator As SilaGroupedCoordinator
     ''' <summary>
@@ -21,7 +21,7 @@ Public NotInheritable Class SilaLicenseSession
     Private _route As SilaLicenseRoute = SilaLicenseRoute.NoCompany
     Private _configuration As String
     Private _key As String
-    Private _identity As SilaCompanyBusinessIdentity
+    Private _identity As VelratoCompanyBusinessIdentity
     Private _identityUnassigned As Boolean
     Private _selectedStatus As SilaCompanyStartupIdentityStatus
     Private _hasSelectedIdentity As Boolean
@@ -48,7 +48,7 @@ Public NotInheritable Class SilaLicenseSession
         End Get
     End Property
 
-    Friend Function OnlineIdentity(registryKey As String, ByRef configuration As String) As SilaCompanyStartupIdentity
+    Friend Function OnlineIdentity(registryKey As String, ByRef configuration As String) As VelratoCompanyStartupIdentity
         SyncLock Gate
             configuration = Nothing
             ' Only a live, non-remembered selection of the same registry key, compared
@@ -61,10 +61,10 @@ Public NotInheritable Class SilaLicenseSession
         End SyncLock
     End Function
 
-    Private Function SelectedIdentity() As SilaCompanyStartupIdentity
+    Private Function SelectedIdentity() As VelratoCompanyStartupIdentity
         ' Without an identity the stored selection status is kept; with one, the status always
         ' reads CompanyIdentityAvailable.
-        Return New SilaCompanyStartupIdentity(_key,
+        Return New VelratoCompanyStartupIdentity(_key,
                                               If(_identity Is Nothing,
                                                  _selectedStatus,
                                                  SilaCompanyStartupIdentityStatus.CompanyIdentityAvailable),
@@ -73,12 +73,12 @@ Public NotInheritable Class SilaLicenseSession
 
     Public Sub New(factory As Func(Of SilaGroupedCoordinator),
                    app As Func(Of String),
-                   read As Func(Of String, String, SilaCompanyStartupIdentity),
-                   capture As Func(Of String, String, SilaCompanyBusinessIdentity),
-                   associate As Func(Of String, String, Guid, Guid, Guid, SilaCompanyBusinessIdentity),
-                   transport As Func(Of SilaGroupedRequest, String, Integer, SilaGroupedResponse),
-                   publish As Action(Of SilaLicenseWork, SilaGroupedStateResult),
-                   Optional rebind As Func(Of String, String, Guid, Guid, Guid, SilaCompanyBusinessIdentity) = Nothing)
+                   read As Func(Of String, String, VelratoCompanyStartupIdentity),
+                   capture As Func(Of String, String, VelratoCompanyBusinessIdentity),
+                   associate As Func(Of String, String, Guid, Guid, Guid, VelratoCompanyBusinessIdentity),
+                   transport As Func(Of VelratoGroupedRequest, String, Integer, VelratoGroupedResponse),
+                   publish As Action(Of SilaLicenseWork, VelratoGroupedStateResult),
+                   Optional rebind As Func(Of String, String, Guid, Guid, Guid, VelratoCompanyBusinessIdentity) = Nothing)
         _factory = factory
         _app = app
         _read = read
@@ -104,12 +104,12 @@ Public NotInheritable Class SilaLicenseSession
                 ' With no selection this equals the digest BeginSelection builds for a Nothing
                 ' configuration and a Nothing key, because concatenating Nothing yields an empty
                 ' string.
-                Return If(_selectionDigest, SilaGroupedPaths.Hash(ChrW(0) & "NO_COMPANY"))
+                Return If(_selectionDigest, VelratoGroupedPaths.Hash(ChrW(0) & "NO_COMPANY"))
             End SyncLock
         End Get
     End Property
 
-    Friend ReadOnly Property ReplacementPaths As SilaGroupedPaths
+    Friend ReadOnly Property ReplacementPaths As VelratoGroupedPaths
         Get
             SyncLock Gate
                 Return Coordinator.StoragePaths
@@ -162,7 +162,7 @@ Public NotInheritable Class SilaLicenseSession
         If Not _coordinator Is Nothing Then _coordinator.ClearContext()
         ' The not-allowed state is published with work captured after the epoch bump, so listeners
         ' see the new epoch.
-        _publish(CaptureWork, New SilaGroupedStateResult(status, False, Nothing, Nothing, Nothing, False))
+        _publish(CaptureWork, New VelratoGroupedStateResult(status, False, Nothing, Nothing, Nothing, False))
     End Sub
 
     Public Sub ClearCompany()
@@ -191,7 +191,7 @@ Public NotInheritable Class SilaLicenseSession
     Private Sub BeginSelection(configuration As String, registryKey As String)
         ' The NUL separator keeps pairs such as ("ab","c") and ("a","bc") from hashing the same
         ' text. A missing key is hashed as "NO_COMPANY".
-        _selectionDigest = SilaGroupedPaths.Hash(configuration & ChrW(0) &
+        _selectionDigest = VelratoGroupedPaths.Hash(configuration & ChrW(0) &
                                                  (If(registryKey, "NO_COMPANY")))
         _configuration = configuration
         _key = registryKey
@@ -203,11 +203,11 @@ Public NotInheritable Class SilaLicenseSession
     End Sub
 
 
-    Public Sub SelectCompanyRemembered(configuration As String, registryKey As String, identity As SilaCompanyStartupIdentity, Optional savedSelectionDigest As String = Nothing)
+    Public Sub SelectCompanyRemembered(configuration As String, registryKey As String, identity As VelratoCompanyStartupIdentity, Optional savedSelectionDigest As String = Nothing)
         SelectVerifiedCompany(configuration, registryKey, identity, True, savedSelectionDigest)
     End Sub
 
-    Friend Sub SelectVerifiedCompany(configuration As String, registryKey As String, selected As SilaCompanyStartupIdentity, readOnlyIdentity As Boolean, Optional savedSelectionDigest As String = Nothing)
+    Friend Sub SelectVerifiedCompany(configuration As String, registryKey As String, selected As VelratoCompanyStartupIdentity, readOnlyIdentity As Boolean, Optional savedSelectionDigest As String = Nothing)
         SyncLock Gate
             BeginSelection(configuration, registryKey)
             _remembered = readOnlyIdentity
@@ -223,7 +223,7 @@ Public NotInheritable Class SilaLicenseSession
     End Sub
 
     Private Sub ApplySelection(configuration As String, registryKey As String,
-                               selected As SilaCompanyStartupIdentity)
+                               selected As VelratoCompanyStartupIdentity)
         ' The identity read must belong to the requested key, compared case-insensitively.
         If selected Is Nothing OrElse String.IsNullOrWhiteSpace(registryKey) OrElse
            Not String.Equals(selected.RegistryKey, registryKey, StringComparison.OrdinalIgnoreCase) Then
@@ -233,7 +233,7 @@ Public NotInheritable Class SilaLicenseSession
         _hasSelectedIdentity = True
         _identity = selected.Identity
         _identityUnassigned = selected.Status = SilaCompanyStartupIdentityStatus.LegacyIdentityUnassigned
-        Dim groupedSelection As SilaGroupedSavedBindingResult = Nothing
+        Dim groupedSelection As VelratoGroupedSavedBindingResult = Nothing
         ' A legacy-flagged identity may still have grouped state saved by the coordinator, and
         ' that saved state overrides the registry flag.
         If _identity IsNot Nothing AndAlso Not _identity.GroupedRequired Then
@@ -291,13 +291,13 @@ Public NotInheritable Class SilaLicenseSession
         Evaluate(CaptureWork())
     End Sub
 
-    Public Function Evaluate(work As SilaLicenseWork) As SilaGroupedStateResult
+    Public Function Evaluate(work As SilaLicenseWork) As VelratoGroupedStateResult
         SyncLock Gate
-            If Not IsCurrent(work) Then Return New SilaGroupedStateResult(
+            If Not IsCurrent(work) Then Return New VelratoGroupedStateResult(
                 "STALE_CONTEXT", False, Nothing, Nothing, Nothing, False)
-            Dim result As SilaGroupedStateResult
+            Dim result As VelratoGroupedStateResult
             If _route <> SilaLicenseRoute.Grouped OrElse work.Context Is Nothing Then
-                result = New SilaGroupedStateResult(_blocked, False, Nothing, Nothing,
+                result = New VelratoGroupedStateResult(_blocked, False, Nothing, Nothing,
                                                     Nothing, False)
             Else
                 result = Coordinator.Evaluate(work.Context, Nothing)
@@ -316,11 +316,11 @@ Public NotInheritable Class SilaLicenseSession
 
     Public Function Discover(work As SilaLicenseWork, code As String,
                              password As String) As SilaLicenseDiscovery
-        Dim request As SilaGroupedRequest
+        Dim request As VelratoGroupedRequest
         SyncLock Gate
             If _remembered Then Throw New InvalidOperationException(ConnectionRequiredLine)
             If Not IsCurrent(work) Then Throw New InvalidOperationException("STALE_CONTEXT")
-            request = New SilaGroupedRequest(SilaGroupedOperation.Describe, _app(),
+            request = New VelratoGroupedRequest(SilaGroupedOperation.Describe, _app(),
                                              code, Nothing, Guid.Empty, work.Epoch, 0, 0, Nothing,
                                              Nothing, 0, Nothing, Nothing)
         End SyncLock
@@ -361,7 +361,7 @@ Public NotInheritable Class SilaLicenseSession
 
     Public Function ReleaseGroupedCompany(discovery As SilaLicenseDiscovery,
         lockedBusinessId As Guid,
-        release As Func(Of String, String, Guid, Guid, SilaCompanyBusinessIdentity),
+        release As Func(Of String, String, Guid, Guid, VelratoCompanyBusinessIdentity),
         Optional replacementSaved As Boolean = False) As SilaLicenseWork
         SyncLock Gate
             If _remembered Then Return Nothing
@@ -421,10 +421,10 @@ Public NotInheritable Class SilaLicenseSession
     Public Function Activate(discovery As SilaLicenseDiscovery, business As Guid,
                              Optional replacementRequestId As Guid = Nothing,
                              Optional previousCode As String = Nothing,
-                             Optional serverAccepted As Action = Nothing) As SilaGroupedStateResult
+                             Optional serverAccepted As Action = Nothing) As VelratoGroupedStateResult
         ' Checked again under Gate and in ActivateCore, because the selection can become
         ' remembered between these checks.
-        If UsingRememberedIdentity Then Return New SilaGroupedStateResult(
+        If UsingRememberedIdentity Then Return New VelratoGroupedStateResult(
             "BRANCH_ONLINE_REQUIRED", False, Nothing, Nothing, Nothing, False)
         If replacementRequestId = Guid.Empty Then
             Return ActivateCore(discovery, business, Guid.Empty, Nothing, Nothing)
@@ -433,7 +433,7 @@ Public NotInheritable Class SilaLicenseSession
         ' transaction while the session gate is held, so the selection cannot
         ' change before server admission.
         SyncLock Gate
-            If _remembered Then Return New SilaGroupedStateResult(
+            If _remembered Then Return New VelratoGroupedStateResult(
                 "BRANCH_ONLINE_REQUIRED", False, Nothing, Nothing, Nothing, False)
             ' A rejected replacement must restore the selection made before the
             ' transaction started, including grouped candidates remembered by the session.
@@ -465,7 +465,7 @@ Public NotInheritable Class SilaLicenseSession
                                                      SelectCompany(savedConfiguration, savedKey)
                                                  End If
                                              End Sub
-            Dim result As SilaGroupedStateResult
+            Dim result As VelratoGroupedStateResult
             Try
                 result = Coordinator.WithExplicitReplacement(
                     Function() ActivateCore(discovery, business, replacementRequestId,
@@ -482,20 +482,20 @@ Public NotInheritable Class SilaLicenseSession
 
     Private Function ActivateCore(discovery As SilaLicenseDiscovery, business As Guid,
                                   replacementRequestId As Guid, previousCode As String,
-                                  serverAccepted As Action) As SilaGroupedStateResult
+                                  serverAccepted As Action) As VelratoGroupedStateResult
         Dim work As SilaLicenseWork
         Dim publish As Action
-        Dim request As SilaGroupedRequest
+        Dim request As VelratoGroupedRequest
         SyncLock Gate
-            If _remembered Then Return New SilaGroupedStateResult(
+            If _remembered Then Return New VelratoGroupedStateResult(
                 "BRANCH_ONLINE_REQUIRED", False, Nothing, Nothing, Nothing, False)
-            If discovery Is Nothing OrElse Not IsCurrent(discovery.Work) Then Return New SilaGroupedStateResult(
+            If discovery Is Nothing OrElse Not IsCurrent(discovery.Work) Then Return New VelratoGroupedStateResult(
                 "STALE_CONTEXT", False, Nothing, Nothing, Nothing, False)
             If _route = SilaLicenseRoute.NoCompany OrElse _route = SilaLicenseRoute.Unknown OrElse
-               String.IsNullOrWhiteSpace(_key) Then Return New SilaGroupedStateResult(
+               String.IsNullOrWhiteSpace(_key) Then Return New VelratoGroupedStateResult(
                 "SELECT_COMPANY_FIRST", False, Nothing, Nothing, Nothing, False)
             If discovery.Response.Outcome <> SilaGroupedOutcome.Ungrouped OrElse
-               Not discovery.Response.Businesses.Any(Function(item) item.BusinessId = business) Then Return New SilaGroupedStateResult(
+               Not discovery.Response.Businesses.Any(Function(item) item.BusinessId = business) Then Return New VelratoGroupedStateResult(
                 "BUSINESS_SELECTION_REQUIRED", False, Nothing, Nothing, Nothing, False)
             Dim rebind = False
             ' A company already locked to a grouped business may switch business only when a
@@ -507,7 +507,7 @@ Public NotInheritable Class SilaLicenseSession
                     rebind = _rebind IsNot Nothing AndAlso
                              Not discovery.Response.Businesses.Any(
                                  Function(item) item.BusinessId = lockedBusiness)
-                    If Not rebind Then Return New SilaGroupedStateResult(
+                    If Not rebind Then Return New VelratoGroupedStateResult(
                         "BUSINESS_MISMATCH", False, Nothing, Nothing, Nothing, False)
                     ' Only a locked business that the server no longer offers may
                     ' be rebound; the rebind commits only after server admission.
@@ -553,7 +553,7 @@ Public NotInheritable Class SilaLicenseSession
         ' Built outside Gate from the captured work, adding the replacement id and previous code.
         ' On the plain path the server call therefore does not hold the lock.
         Dim create = work.Context.CreateRequest(SilaGroupedOperation.Activate, Nothing, Nothing, 0)
-        Dim activationRequest = New SilaGroupedRequest(create.Operation,
+        Dim activationRequest = New VelratoGroupedRequest(create.Operation,
                                                        create.AppCode,
                                                        create.ActivationCode,
                                                        create.DeviceFingerprint,
@@ -576,8 +576,8 @@ Public NotInheritable Class SilaLicenseSession
         Return Commit(work, response, publish)
     End Function
 
-    Private Function Fetch(request As SilaGroupedRequest, password As String,
-                           timeout As Integer) As SilaGroupedResponse
+    Private Function Fetch(request As VelratoGroupedRequest, password As String,
+                           timeout As Integer) As VelratoGroupedResponse
         ' A remembered identity gets TransportUnavailable without any network call.
         If UsingRememberedIdentity Then Return SilaGroupedProtocol.Failure(
             request, SilaGroupedOutcome.TransportUnavailable, Nothing)
@@ -597,10 +597,10 @@ Public NotInheritable Class SilaLicenseSession
         End Try
     End Function
 
-    Public Function Refresh(work As SilaLicenseWork, timeout As Integer) As SilaGroupedStateResult
-        Dim request As SilaGroupedRequest
+    Public Function Refresh(work As SilaLicenseWork, timeout As Integer) As VelratoGroupedStateResult
+        Dim request As VelratoGroupedRequest
         SyncLock Gate
-            If Not IsCurrent(work) Then Return New SilaGroupedStateResult(
+            If Not IsCurrent(work) Then Return New VelratoGroupedStateResult(
                 "STALE_CONTEXT", False, Nothing, Nothing, Nothing, False)
             ' Evaluate runs before the lease request so a device revision change moves the
             ' coordinator to its new context. The work is then captured again and used in place of
@@ -616,16 +616,16 @@ Public NotInheritable Class SilaLicenseSession
         Return Commit(work, Fetch(request, Nothing, timeout), Nothing)
     End Function
 
-    Private Function Commit(work As SilaLicenseWork, response As SilaGroupedResponse,
-                            association As Action) As SilaGroupedStateResult
+    Private Function Commit(work As SilaLicenseWork, response As VelratoGroupedResponse,
+                            association As Action) As VelratoGroupedStateResult
         SyncLock Gate
-            If Not IsCurrent(work) Then Return New SilaGroupedStateResult(
+            If Not IsCurrent(work) Then Return New VelratoGroupedStateResult(
                 "STALE_CONTEXT", False, Nothing, Nothing, Nothing, False)
             Dim result = Coordinator.Commit(work.Context, response, association)
             ' Coordinator.Commit can itself report STALE_CONTEXT. In that case nothing is
             ' persisted or published.
             If work.Epoch <> _epoch OrElse result.Status = "STALE_CONTEXT" Then
-                Return New SilaGroupedStateResult(
+                Return New VelratoGroupedStateResult(
                     "STALE_CONTEXT", False, Nothing, Nothing, Nothing, False)
             End If
             ' After server admission the selected legacy identity is persisted
@@ -650,39 +650,39 @@ Public NotInheritable Class SilaLicenseSession
         End SyncLock
     End Function
 
-    Public Function EvaluateResource(work As SilaLicenseWork, kind As String, key As String) As SilaGroupedStateResult
+    Public Function EvaluateResource(work As SilaLicenseWork, kind As String, key As String) As VelratoGroupedStateResult
         SyncLock Gate
-            If Not IsCurrent(work) Then Return New SilaGroupedStateResult(
+            If Not IsCurrent(work) Then Return New VelratoGroupedStateResult(
                 "STALE_CONTEXT", False, Nothing, Nothing, Nothing, False)
             ' Legacy companies have no limited resources, so every resource is allowed.
-            If work.Route = SilaLicenseRoute.Legacy Then Return New SilaGroupedStateResult(
+            If work.Route = SilaLicenseRoute.Legacy Then Return New VelratoGroupedStateResult(
                 "LEGACY_RESOURCE", True, Nothing, Nothing, Nothing, False)
-            If work.Route <> SilaLicenseRoute.Grouped OrElse work.Context Is Nothing Then Return New SilaGroupedStateResult(
+            If work.Route <> SilaLicenseRoute.Grouped OrElse work.Context Is Nothing Then Return New VelratoGroupedStateResult(
                 "GROUPED_CONTEXT_REQUIRED", False, Nothing, Nothing, Nothing, False)
-            If Not SilaGroupedRequest.IsCanonicalResource(kind, key) Then Return New SilaGroupedStateResult(
+            If Not VelratoGroupedRequest.IsCanonicalResource(kind, key) Then Return New VelratoGroupedStateResult(
                 "RESOURCE_IDENTITY_REQUIRED", False, Nothing, Nothing, Nothing, False)
             Dim result = Coordinator.Evaluate(work.Context,
                                               work.Context.CreateRequest(SilaGroupedOperation.ResourceLease, kind, key, 0))
             ' Publishing re-evaluates the device and can move the coordinator to a new context, so
             ' the work is checked again afterwards.
             PublishResourceDeviceState()
-            If Not IsCurrent(work) Then Return New SilaGroupedStateResult(
+            If Not IsCurrent(work) Then Return New VelratoGroupedStateResult(
                 "STALE_CONTEXT", False, Nothing, Nothing, Nothing, False)
             Return result
         End SyncLock
     End Function
 
     Public Function AcquireResource(work As SilaLicenseWork, kind As String,
-                                    key As String, Optional timeout As Integer = 8) As SilaGroupedStateResult
-        Dim request As SilaGroupedRequest
+                                    key As String, Optional timeout As Integer = 8) As VelratoGroupedStateResult
+        Dim request As VelratoGroupedRequest
         SyncLock Gate
-            If Not IsCurrent(work) Then Return New SilaGroupedStateResult(
+            If Not IsCurrent(work) Then Return New VelratoGroupedStateResult(
                 "STALE_CONTEXT", False, Nothing, Nothing, Nothing, False)
-            If work.Route = SilaLicenseRoute.Legacy Then Return New SilaGroupedStateResult(
+            If work.Route = SilaLicenseRoute.Legacy Then Return New VelratoGroupedStateResult(
                 "LEGACY_RESOURCE", True, Nothing, Nothing, Nothing, False)
-            If work.Route <> SilaLicenseRoute.Grouped OrElse work.Context Is Nothing Then Return New SilaGroupedStateResult(
+            If work.Route <> SilaLicenseRoute.Grouped OrElse work.Context Is Nothing Then Return New VelratoGroupedStateResult(
                 "GROUPED_CONTEXT_REQUIRED", False, Nothing, Nothing, Nothing, False)
-            If Not SilaGroupedRequest.IsCanonicalResource(kind, key) Then Return New SilaGroupedStateResult(
+            If Not VelratoGroupedRequest.IsCanonicalResource(kind, key) Then Return New VelratoGroupedStateResult(
                 "RESOURCE_IDENTITY_REQUIRED", False, Nothing, Nothing, Nothing, False)
             ' A remembered identity gets only the local evaluation; no lease is requested from the
             ' server.
@@ -691,7 +691,7 @@ Public NotInheritable Class SilaLicenseSession
             ' cardinality intentionally survives generation and revision changes.
             Dim state = Coordinator.Evaluate(work.Context, Nothing)
             PublishResourceDeviceState()
-            If Not IsCurrent(work) Then Return New SilaGroupedStateResult(
+            If Not IsCurrent(work) Then Return New VelratoGroupedStateResult(
                 "STALE_CONTEXT", False, Nothing, Nothing, Nothing, False)
             If Not state.Allowed Then Return state
             request = work.Context.CreateRequest(SilaGroupedOperation.ResourceLease, kind, key, 0)
@@ -700,11 +700,11 @@ Public NotInheritable Class SilaLicenseSession
         ' and after the commit.
         Dim response = Fetch(request, Nothing, timeout)
         SyncLock Gate
-            If Not IsCurrent(work) Then Return New SilaGroupedStateResult(
+            If Not IsCurrent(work) Then Return New VelratoGroupedStateResult(
                 "STALE_CONTEXT", False, Nothing, Nothing, Nothing, False)
             Dim result = Coordinator.Commit(work.Context, response, Nothing)
             PublishResourceDeviceState()
-            If Not IsCurrent(work) Then Return New SilaGroupedStateResult(
+            If Not IsCurrent(work) Then Return New VelratoGroupedStateResult(
                 "STALE_CONTEXT", False, Nothing, Nothing, Nothing, False)
             Return result
         End SyncLock
@@ -719,9 +719,9 @@ Public NotInheritable Class SilaLicenseSession
         _publish(CaptureWork(), state)
     End Sub
 
-    Public Function Checkpoint(work As SilaLicenseWork) As SilaGroupedStateResult
+    Public Function Checkpoint(work As SilaLicenseWork) As VelratoGroupedStateResult
         SyncLock Gate
-            If Not IsCurrent(work) Then Return New SilaGroupedStateResult(
+            If Not IsCurrent(work) Then Return New VelratoGroupedStateResult(
                 "STALE_CONTEXT", False, Nothing, Nothing, Nothing, False)
             ' Without a context, Evaluate publishes the blocked status.
             If work.Context Is Nothing Then Return Evaluate(work)
@@ -732,7 +732,7 @@ Public NotInheritable Class SilaLicenseSession
     End Function
 
     Public Function Reset(work As SilaLicenseWork) As Boolean
-        Dim ticket As SilaGroupedResetTicket
+        Dim ticket As VelratoGroupedResetTicket
         Dim currentWork As SilaLicenseWork
         SyncLock Gate
             If _remembered Then Return False
@@ -742,7 +742,7 @@ Public NotInheritable Class SilaLicenseSession
                 ' exception still reaches the caller.
                 ticket = Coordinator.BeginReset(work.Context)
             Finally
-                _publish(CaptureWork(), New SilaGroupedStateResult(
+                _publish(CaptureWork(), New VelratoGroupedStateResult(
                     "RESET_PENDING", False, Nothing, Nothing, Nothing, False))
             End Try
             ' Captured after BeginReset, so Commit checks against the state the reset left.

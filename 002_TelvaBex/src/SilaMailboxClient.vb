@@ -82,7 +82,7 @@ Partial Public NotInheritable Class SilaMailboxClient
     ' =================================================================
 
     ''' <summary>Creates or relabels the mailbox over the owner route.</summary>
-    Public Async Function EnsureMailboxAsync(label As String, token As CancellationToken) As Task(Of SilaMailboxResult)
+    Public Async Function EnsureMailboxAsync(label As String, token As CancellationToken) As Task(Of VelratoMailboxResult)
         Dim body As New JObject From {{"label", If(label, String.Empty)}}
         Using http = Await ExchangeAsync(
             Function() JsonRequest(HttpMethod.Put, MailboxRoute(String.Empty), body),
@@ -93,7 +93,7 @@ Partial Public NotInheritable Class SilaMailboxClient
 
     ''' <summary>Registers a device: its public key, branch, device code and label.
     ''' Owner route only.</summary>
-    Public Async Function PutDeviceAsync(device As SilaMailboxDevice, token As CancellationToken) As Task(Of SilaMailboxResult)
+    Public Async Function PutDeviceAsync(device As VelratoMailboxDevice, token As CancellationToken) As Task(Of VelratoMailboxResult)
         ' A missing device or empty key is refused locally, before any call.
         If device Is Nothing OrElse device.DeviceKey = Guid.Empty Then Return Local("refused", "bad_device")
         Dim body As New JObject From {
@@ -109,7 +109,7 @@ Partial Public NotInheritable Class SilaMailboxClient
     End Function
 
     ''' <summary>Removes a device from the registry.</summary>
-    Public Async Function RemoveDeviceAsync(deviceKey As Guid, token As CancellationToken) As Task(Of SilaMailboxResult)
+    Public Async Function RemoveDeviceAsync(deviceKey As Guid, token As CancellationToken) As Task(Of VelratoMailboxResult)
         Using http = Await ExchangeAsync(
             Function() New HttpRequestMessage(HttpMethod.Delete, MailboxRoute("/devices/" & KeyText(deviceKey))),
             AuthMode.Owner, JsonTimeoutSeconds, False, token).ConfigureAwait(False)
@@ -118,7 +118,7 @@ Partial Public NotInheritable Class SilaMailboxClient
     End Function
 
     ''' <summary>One page of uploaded work items after the given cursor.</summary>
-    Public Async Function ListWorkAsync(afterCursor As String, token As CancellationToken) As Task(Of SilaMailboxResult(Of SilaMailboxWorkPage))
+    Public Async Function ListWorkAsync(afterCursor As String, token As CancellationToken) As Task(Of VelratoMailboxResult(Of VelratoMailboxWorkPage))
         ' An empty cursor requests the first page. The cursor is escaped because it is passed
         ' through as an opaque query value.
         Dim route As String = MailboxRoute("/work?limit=" & ListLimit.ToString(CultureInfo.InvariantCulture) &
@@ -126,8 +126,8 @@ Partial Public NotInheritable Class SilaMailboxClient
         Using http = Await ExchangeAsync(
             Function() New HttpRequestMessage(HttpMethod.Get, route),
             AuthMode.Owner, JsonTimeoutSeconds, False, token).ConfigureAwait(False)
-            If Not http.Success Then Return Failure(Of SilaMailboxWorkPage)(http)
-            Dim page As New SilaMailboxWorkPage()
+            If Not http.Success Then Return Failure(Of VelratoMailboxWorkPage)(http)
+            Dim page As New VelratoMailboxWorkPage()
             Dim doc As JObject = http.Json
             If doc IsNot Nothing Then
                 ' Next is empty when the service sends no cursor.
@@ -157,7 +157,7 @@ Partial Public NotInheritable Class SilaMailboxClient
     ''' <summary>Reports the owner's verdict on a work item: imported or rejected,
     ''' with an optional code.</summary>
     Public Async Function AckWorkAsync(itemId As Guid, imported As Boolean, code As String,
-                                       token As CancellationToken) As Task(Of SilaMailboxResult)
+                                       token As CancellationToken) As Task(Of VelratoMailboxResult)
         Dim body As New JObject From {
             {"result", If(imported, "imported", "rejected")},
             {"code", If(code, String.Empty)}}
@@ -171,7 +171,7 @@ Partial Public NotInheritable Class SilaMailboxClient
     ''' <summary>Uploads an answers blob for a device over the owner route; the
     ''' SHA-256 of the raw bytes and the serial travel in headers.</summary>
     Public Async Function PutAnswersAsync(deviceKey As Guid, serial As Long, bytes As Byte(),
-                                          token As CancellationToken) As Task(Of SilaMailboxResult)
+                                          token As CancellationToken) As Task(Of VelratoMailboxResult)
         Dim answersBytes As Byte() = bytes
         If answersBytes Is Nothing OrElse answersBytes.Length = 0 Then Return Local("refused", "empty_answers")
         If answersBytes.Length > MaxAnswersBytes Then Return Local("refused", "answers_too_large")
@@ -199,7 +199,7 @@ Partial Public NotInheritable Class SilaMailboxClient
     ''' then completes it. <paramref name="progress"/> reports absolute bytes sent.</summary>
     Public Async Function UploadSnapshotAsync(snapshotId As Guid, filePath As String,
                                               manifest As Byte(), progress As IProgress(Of Long),
-                                              token As CancellationToken) As Task(Of SilaMailboxResult)
+                                              token As CancellationToken) As Task(Of VelratoMailboxResult)
         Dim size As Long = 0
         If Not TryFileSize(filePath, size) Then Return Local("refused", "file_missing")
         If size <= 0 Then Return Local("refused", "file_empty")
@@ -253,12 +253,12 @@ Partial Public NotInheritable Class SilaMailboxClient
 
     ''' <summary>Mailbox status for the owner: usage, quota, devices and the latest
     ''' snapshot.</summary>
-    Public Async Function OwnerStatusAsync(token As CancellationToken) As Task(Of SilaMailboxResult(Of SilaMailboxOwnerStatus))
+    Public Async Function OwnerStatusAsync(token As CancellationToken) As Task(Of VelratoMailboxResult(Of VelratoMailboxOwnerStatus))
         Using http = Await ExchangeAsync(
             Function() New HttpRequestMessage(HttpMethod.Get, MailboxRoute("/status")),
             AuthMode.Owner, JsonTimeoutSeconds, False, token).ConfigureAwait(False)
-            If Not http.Success Then Return Failure(Of SilaMailboxOwnerStatus)(http)
-            Dim status As New SilaMailboxOwnerStatus()
+            If Not http.Success Then Return Failure(Of VelratoMailboxOwnerStatus)(http)
+            Dim status As New VelratoMailboxOwnerStatus()
             Dim doc As JObject = http.Json
             If doc IsNot Nothing Then
                 status.ServerUtc = UtcOf(doc, "serverUtc").GetValueOrDefault()
@@ -278,7 +278,7 @@ Partial Public NotInheritable Class SilaMailboxClient
                 ' The snapshot is set only when its id parses, so a missing block and a
                 ' malformed one both leave Snapshot unset.
                 If snapshot IsNot Nothing AndAlso GuidOf(snapshot, "snapshotId") <> Guid.Empty Then
-                    status.Snapshot = New SilaMailboxSnapshotInfo With {
+                    status.Snapshot = New VelratoMailboxSnapshotInfo With {
                         .SnapshotId = GuidOf(snapshot, "snapshotId"),
                         .CreatedUtc = UtcOf(snapshot, "createdUtc").GetValueOrDefault(),
                         .Size = LongOf(snapshot, "size"),
@@ -297,20 +297,20 @@ Partial Public NotInheritable Class SilaMailboxClient
     ''' transfer when the service already holds it, otherwise sends the chunks from the
     ''' reported offset and completes the item.</summary>
     Public Async Function UploadWorkAsync(itemId As Guid, filePath As String, firstSeq As Long, lastSeq As Long,
-                                          token As CancellationToken) As Task(Of SilaMailboxResult(Of SilaMailboxWorkState))
+                                          token As CancellationToken) As Task(Of VelratoMailboxResult(Of VelratoMailboxWorkState))
         Dim size As Long = 0
-        If Not TryFileSize(filePath, size) Then Return LocalOf(Of SilaMailboxWorkState)("refused", "file_missing")
-        If size <= 0 Then Return LocalOf(Of SilaMailboxWorkState)("refused", "file_empty")
-        If size > MaxWorkBytes Then Return LocalOf(Of SilaMailboxWorkState)("refused", "file_too_large")
+        If Not TryFileSize(filePath, size) Then Return LocalOf(Of VelratoMailboxWorkState)("refused", "file_missing")
+        If size <= 0 Then Return LocalOf(Of VelratoMailboxWorkState)("refused", "file_empty")
+        If size > MaxWorkBytes Then Return LocalOf(Of VelratoMailboxWorkState)("refused", "file_too_large")
         Dim sha As String
         Try
             sha = Await HashFileAsync(filePath, token).ConfigureAwait(False)
         Catch ex As IOException
-            Return LocalOf(Of SilaMailboxWorkState)("refused", "file_unreadable")
+            Return LocalOf(Of VelratoMailboxWorkState)("refused", "file_unreadable")
         Catch ex As UnauthorizedAccessException
-            Return LocalOf(Of SilaMailboxWorkState)("refused", "file_unreadable")
+            Return LocalOf(Of VelratoMailboxWorkState)("refused", "file_unreadable")
         Catch ex As OperationCanceledException
-            Return LocalOf(Of SilaMailboxWorkState)("transport", "cancelled")
+            Return LocalOf(Of VelratoMailboxWorkState)("transport", "cancelled")
         End Try
         Dim createdBody As New JObject From {
             {"itemId", KeyText(itemId)},
@@ -325,7 +325,7 @@ Partial Public NotInheritable Class SilaMailboxClient
         Using created = Await ExchangeAsync(
             Function() JsonRequest(HttpMethod.Post, MailboxRoute("/work"), createdBody),
             AuthMode.Device, JsonTimeoutSeconds, False, token).ConfigureAwait(False)
-            If Not created.Success Then Return Failure(Of SilaMailboxWorkState)(created)
+            If Not created.Success Then Return Failure(Of VelratoMailboxWorkState)(created)
             If created.Json IsNot Nothing Then
                 ' An absent offset or chunkBytes reads as 0, which means "start at byte 0" and
                 ' "use the default chunk size".
@@ -337,19 +337,19 @@ Partial Public NotInheritable Class SilaMailboxClient
         ' Already stored or acked: nothing is sent, and the result reports the whole file as
         ' transferred with a nominal 200.
         If state = "stored" OrElse state = "acked" Then
-            Return SuccessOf(Of SilaMailboxWorkState)(200, New SilaMailboxWorkState With {.State = state, .Offset = size})
+            Return SuccessOf(Of VelratoMailboxWorkState)(200, New VelratoMailboxWorkState With {.State = state, .Offset = size})
         End If
         Dim workRoute As String = "/work/" & KeyText(itemId)
         Using uploaded = Await PushFileAsync(workRoute & "/chunk",
               AuthMode.Device, filePath, size, sentOffset, chunkBytes, Nothing, token).ConfigureAwait(False)
-            If Not uploaded.Success Then Return Failure(Of SilaMailboxWorkState)(uploaded)
+            If Not uploaded.Success Then Return Failure(Of VelratoMailboxWorkState)(uploaded)
         End Using
         Using completed = Await ExchangeAsync(
             Function() JsonRequest(HttpMethod.Post, MailboxRoute(workRoute & "/complete"), New JObject()),
             AuthMode.Device, ChunkTimeoutSeconds, False, token).ConfigureAwait(False)
-            If Not completed.Success Then Return Failure(Of SilaMailboxWorkState)(completed)
+            If Not completed.Success Then Return Failure(Of VelratoMailboxWorkState)(completed)
             ' Without a state in the completion reply the item is reported as "stored".
-            Dim result As New SilaMailboxWorkState With {.State = "stored", .Offset = size}
+            Dim result As New VelratoMailboxWorkState With {.State = "stored", .Offset = size}
             If completed.Json IsNot Nothing Then
                 Dim reported As String = TextOf(completed.Json, "state").ToLowerInvariant()
                 If reported <> "" Then result.State = reported
@@ -361,12 +361,12 @@ Partial Public NotInheritable Class SilaMailboxClient
 
     ''' <summary>The service's state of one work item: stored offset and, once acked,
     ''' the owner's verdict. A missing item is the typed <c>not_found</c>.</summary>
-    Public Async Function WorkStateAsync(itemId As Guid, token As CancellationToken) As Task(Of SilaMailboxResult(Of SilaMailboxWorkState))
+    Public Async Function WorkStateAsync(itemId As Guid, token As CancellationToken) As Task(Of VelratoMailboxResult(Of VelratoMailboxWorkState))
         Using http = Await ExchangeAsync(
             Function() New HttpRequestMessage(HttpMethod.Get, MailboxRoute("/work/" & KeyText(itemId))),
             AuthMode.Device, JsonTimeoutSeconds, False, token).ConfigureAwait(False)
-            If Not http.Success Then Return Failure(Of SilaMailboxWorkState)(http)
-            Dim state As New SilaMailboxWorkState()
+            If Not http.Success Then Return Failure(Of VelratoMailboxWorkState)(http)
+            Dim state As New VelratoMailboxWorkState()
             Dim doc As JObject = http.Json
             If doc IsNot Nothing Then
                 state.State = TextOf(doc, "state").ToLowerInvariant()
@@ -380,7 +380,7 @@ Partial Public NotInheritable Class SilaMailboxClient
     End Function
 
     ''' <summary>Asks the owner for a fresh snapshot.</summary>
-    Public Async Function RequestRefreshAsync(token As CancellationToken) As Task(Of SilaMailboxResult)
+    Public Async Function RequestRefreshAsync(token As CancellationToken) As Task(Of VelratoMailboxResult)
         Using http = Await ExchangeAsync(
             Function() New HttpRequestMessage(HttpMethod.Post, MailboxRoute("/refresh-requests")),
             AuthMode.Device, JsonTimeoutSeconds, False, token).ConfigureAwait(False)
@@ -391,7 +391,7 @@ Partial Public NotInheritable Class SilaMailboxClient
     ''' <summary>The owner's current answers blob newer than a serial: 200 = bytes
     ''' (serial and sha from the response headers); 304 or <c>MAILBOX_NO_ANSWERS</c>
     ''' come back as success without a value.</summary>
-    Public Async Function GetAnswersAsync(afterSerial As Long, token As CancellationToken) As Task(Of SilaMailboxResult(Of SilaMailboxAnswers))
+    Public Async Function GetAnswersAsync(afterSerial As Long, token As CancellationToken) As Task(Of VelratoMailboxResult(Of VelratoMailboxAnswers))
         Const route As String = "/answers/self"
         ' A serial of 0 or below omits the query and asks for whatever blob is current.
         Dim getRoute As String = If(afterSerial > 0,
@@ -402,13 +402,13 @@ Partial Public NotInheritable Class SilaMailboxClient
             AuthMode.Device, IdleReadSeconds, True, token).ConfigureAwait(False)
             ' Both empty successes return Value = Nothing, so callers must check Value as well
             ' as Status.
-            If http.Status = 304 Then Return SuccessOf(Of SilaMailboxAnswers)(304, Nothing)
+            If http.Status = 304 Then Return SuccessOf(Of VelratoMailboxAnswers)(304, Nothing)
             ' Only a 404 carrying MAILBOX_NO_ANSWERS means "nothing published" and succeeds
             ' with no value. Any other 404 is the typed not_found.
             If http.Status = 404 AndAlso String.Equals(http.Code, "MAILBOX_NO_ANSWERS", StringComparison.OrdinalIgnoreCase) Then
-                Return SuccessOf(Of SilaMailboxAnswers)(404, Nothing)
+                Return SuccessOf(Of VelratoMailboxAnswers)(404, Nothing)
             End If
-            If Not http.Success Then Return Failure(Of SilaMailboxAnswers)(http)
+            If Not http.Success Then Return Failure(Of VelratoMailboxAnswers)(http)
             Dim bytes As Byte()
             Using body As New MemoryStream()
                 Try
@@ -416,41 +416,41 @@ Partial Public NotInheritable Class SilaMailboxClient
                     Await CopyBodyAsync(http.Response, body, MaxAnswersBytes + 1024, token).ConfigureAwait(False)
                     bytes = body.ToArray()
                 Catch ex As Exception
-                    Return Failure(Of SilaMailboxAnswers)(Failed(ex, token))
+                    Return Failure(Of VelratoMailboxAnswers)(Failed(ex, token))
                 End Try
             End Using
-            If bytes.Length > MaxAnswersBytes Then Return LocalOf(Of SilaMailboxAnswers)("refused", "answers_too_large")
+            If bytes.Length > MaxAnswersBytes Then Return LocalOf(Of VelratoMailboxAnswers)("refused", "answers_too_large")
             Dim serial As Long
             ' The serial header is required; the digest header below is optional.
             If Not Long.TryParse(HeaderOf(http.Response, "X-Sila-Answers-Serial"),
                                  NumberStyles.Integer, CultureInfo.InvariantCulture, serial) Then
-                Return LocalOf(Of SilaMailboxAnswers)("refused", "bad_answers_header")
+                Return LocalOf(Of VelratoMailboxAnswers)("refused", "bad_answers_header")
             End If
             ' The body is checked against the advertised digest; without the header it
             ' is taken as is.
             Dim sha As String = HeaderOf(http.Response, "X-Sila-Sha256").ToLowerInvariant()
             If sha <> "" AndAlso Not String.Equals(sha, SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(bytes)), StringComparison.Ordinal) Then
-                Return LocalOf(Of SilaMailboxAnswers)("refused", "sha_mismatch")
+                Return LocalOf(Of VelratoMailboxAnswers)("refused", "sha_mismatch")
             End If
             ' Sha256 is the header value as sent, so it is empty when the service omitted it.
-            Return Success(http, New SilaMailboxAnswers With {.Bytes = bytes, .Serial = serial, .Sha256 = sha})
+            Return Success(http, New VelratoMailboxAnswers With {.Bytes = bytes, .Serial = serial, .Sha256 = sha})
         End Using
     End Function
 
     ''' <summary>The owner's latest committed snapshot (device route), with its
     ''' manifest; 404 = the typed <c>not_found</c> = nothing committed yet.</summary>
-    Public Async Function LatestSnapshotAsync(token As CancellationToken) As Task(Of SilaMailboxResult(Of SilaMailboxSnapshotInfo))
+    Public Async Function LatestSnapshotAsync(token As CancellationToken) As Task(Of VelratoMailboxResult(Of VelratoMailboxSnapshotInfo))
         Using http = Await ExchangeAsync(
             Function() New HttpRequestMessage(HttpMethod.Get, MailboxRoute("/snapshots/latest")),
             AuthMode.Device, JsonTimeoutSeconds, False, token).ConfigureAwait(False)
-            If Not http.Success Then Return Failure(Of SilaMailboxSnapshotInfo)(http)
+            If Not http.Success Then Return Failure(Of VelratoMailboxSnapshotInfo)(http)
             Dim doc As JObject = http.Json
             ' A 2xx without a parseable snapshotId is reported as server/bad_reply rather than
             ' as an empty success.
             If doc Is Nothing OrElse GuidOf(doc, "snapshotId") = Guid.Empty Then
-                Return LocalOf(Of SilaMailboxSnapshotInfo)("server", "bad_reply")
+                Return LocalOf(Of VelratoMailboxSnapshotInfo)("server", "bad_reply")
             End If
-            Dim info As New SilaMailboxSnapshotInfo With {
+            Dim info As New VelratoMailboxSnapshotInfo With {
                 .SnapshotId = GuidOf(doc, "snapshotId"),
                 .Size = LongOf(doc, "size"),
                 .Sha256 = TextOf(doc, "sha256").ToLowerInvariant(),
@@ -460,7 +460,7 @@ Partial Public NotInheritable Class SilaMailboxClient
                 Try
                     info.Manifest = Convert.FromBase64String(manifest)
                 Catch ex As FormatException
-                    Return LocalOf(Of SilaMailboxSnapshotInfo)("server", "bad_reply")
+                    Return LocalOf(Of VelratoMailboxSnapshotInfo)("server", "bad_reply")
                 End Try
             Else
                 ' Manifest is never Nothing on success: it holds the empty array when the
@@ -473,14 +473,14 @@ Partial Public NotInheritable Class SilaMailboxClient
 
     ''' <summary>Downloads a work item's content over the owner route.</summary>
     Public Function DownloadWorkAsync(itemId As Guid, targetPath As String, expectedSha256 As String,
-                                      token As CancellationToken) As Task(Of SilaMailboxResult)
+                                      token As CancellationToken) As Task(Of VelratoMailboxResult)
         Return DownloadToFileAsync(MailboxRoute("/work/" & KeyText(itemId) & "/content"), targetPath,
                                    expectedSha256, 0L, False, Nothing, AuthMode.Owner, token)
     End Function
 
     ''' <summary>Downloads a snapshot over the device route, resuming a partial file.</summary>
-    Public Function DownloadSnapshotAsync(info As SilaMailboxSnapshotInfo, targetPath As String,
-                                          progress As IProgress(Of Long), token As CancellationToken) As Task(Of SilaMailboxResult)
+    Public Function DownloadSnapshotAsync(info As VelratoMailboxSnapshotInfo, targetPath As String,
+                                          progress As IProgress(Of Long), token As CancellationToken) As Task(Of VelratoMailboxResult)
         If info Is Nothing OrElse info.SnapshotId = Guid.Empty Then
             Return Task.FromResult(Local("refused", "bad_snapshot"))
         End If
@@ -490,12 +490,12 @@ Partial Public NotInheritable Class SilaMailboxClient
 
     ''' <summary>Mailbox status for a device: server time, the owner's last visit and
     ''' the pending work count.</summary>
-    Public Async Function DeviceStatusAsync(token As CancellationToken) As Task(Of SilaMailboxResult(Of SilaMailboxDeviceStatus))
+    Public Async Function DeviceStatusAsync(token As CancellationToken) As Task(Of VelratoMailboxResult(Of VelratoMailboxDeviceStatus))
         Using http = Await ExchangeAsync(
             Function() New HttpRequestMessage(HttpMethod.Get, MailboxRoute("/status")),
             AuthMode.Device, JsonTimeoutSeconds, False, token).ConfigureAwait(False)
-            If Not http.Success Then Return Failure(Of SilaMailboxDeviceStatus)(http)
-            Dim status As New SilaMailboxDeviceStatus()
+            If Not http.Success Then Return Failure(Of VelratoMailboxDeviceStatus)(http)
+            Dim status As New VelratoMailboxDeviceStatus()
             Dim doc As JObject = http.Json
             If doc IsNot Nothing Then
                 status.ServerUtc = UtcOf(doc, "serverUtc").GetValueOrDefault()
@@ -669,7 +669,7 @@ Partial Public NotInheritable Class SilaMailboxClient
     ''' A bad resume is restarted from zero, at most three attempts.</summary>
     Private Async Function DownloadToFileAsync(route As String, targetPath As String, expectedSha As String,
                                                expectedSize As Long, useIfRange As Boolean, progress As IProgress(Of Long),
-                                               auth As AuthMode, token As CancellationToken) As Task(Of SilaMailboxResult)
+                                               auth As AuthMode, token As CancellationToken) As Task(Of VelratoMailboxResult)
         If String.IsNullOrWhiteSpace(targetPath) Then Return Local("refused", "bad_target")
         Dim partPath As String = targetPath & ".part"
         Dim sha As String = If(expectedSha, String.Empty).Trim().ToLowerInvariant()
@@ -793,7 +793,7 @@ Partial Public NotInheritable Class SilaMailboxClient
             ' and rely on the digest alone.
             If expectedSize > 0 AndAlso written <> expectedSize Then
                 DeleteQuietly(partPath)
-                Return New SilaMailboxResult With {.Status = "refused", .Code = "size_mismatch", .HttpStatus = lastStatus}
+                Return New VelratoMailboxResult With {.Status = "refused", .Code = "size_mismatch", .HttpStatus = lastStatus}
             End If
             ' With no expected digest the content is accepted unverified.
             If sha <> "" Then
@@ -807,7 +807,7 @@ Partial Public NotInheritable Class SilaMailboxClient
                 End Try
                 If Not String.Equals(actual, sha, StringComparison.Ordinal) Then
                     DeleteQuietly(partPath)
-                    Return New SilaMailboxResult With {.Status = "refused", .Code = "sha_mismatch", .HttpStatus = lastStatus}
+                    Return New VelratoMailboxResult With {.Status = "refused", .Code = "sha_mismatch", .HttpStatus = lastStatus}
                 End If
             End If
             Try
@@ -823,7 +823,7 @@ Partial Public NotInheritable Class SilaMailboxClient
             End Try
             done = True
         Loop
-        Return New SilaMailboxResult With {.Status = "ok", .HttpStatus = lastStatus}
+        Return New VelratoMailboxResult With {.Status = "ok", .HttpStatus = lastStatus}
     End Function
 
     ''' <summary>Copies the response body to the destination, refusing more than
@@ -1124,8 +1124,8 @@ Partial Public NotInheritable Class SilaMailboxClient
         Return "refused"
     End Function
 
-    Private Shared Function Plain(raw As Reply) As SilaMailboxResult
-        Return New SilaMailboxResult With {.Status = StatusOf(raw), .Code = CodeOf(raw), .HttpStatus = raw.Status}
+    Private Shared Function Plain(raw As Reply) As VelratoMailboxResult
+        Return New VelratoMailboxResult With {.Status = StatusOf(raw), .Code = CodeOf(raw), .HttpStatus = raw.Status}
     End Function
 
     ''' <summary>The stable token a failure reports: the service's code if there is
@@ -1140,24 +1140,24 @@ Partial Public NotInheritable Class SilaMailboxClient
 
     ' ----- Typed-result construction -----
 
-    Private Shared Function Local(status As String, code As String) As SilaMailboxResult
-        Return New SilaMailboxResult With {.Status = status, .Code = code}
+    Private Shared Function Local(status As String, code As String) As VelratoMailboxResult
+        Return New VelratoMailboxResult With {.Status = status, .Code = code}
     End Function
 
-    Private Shared Function LocalOf(Of T)(status As String, code As String) As SilaMailboxResult(Of T)
-        Return New SilaMailboxResult(Of T) With {.Status = status, .Code = code}
+    Private Shared Function LocalOf(Of T)(status As String, code As String) As VelratoMailboxResult(Of T)
+        Return New VelratoMailboxResult(Of T) With {.Status = status, .Code = code}
     End Function
 
-    Private Shared Function Failure(Of T)(raw As Reply) As SilaMailboxResult(Of T)
-        Return New SilaMailboxResult(Of T) With {.Status = StatusOf(raw), .Code = CodeOf(raw), .HttpStatus = raw.Status}
+    Private Shared Function Failure(Of T)(raw As Reply) As VelratoMailboxResult(Of T)
+        Return New VelratoMailboxResult(Of T) With {.Status = StatusOf(raw), .Code = CodeOf(raw), .HttpStatus = raw.Status}
     End Function
 
-    Private Shared Function Success(Of T)(raw As Reply, value As T) As SilaMailboxResult(Of T)
-        Return New SilaMailboxResult(Of T) With {.Status = "ok", .HttpStatus = raw.Status, .Value = value}
+    Private Shared Function Success(Of T)(raw As Reply, value As T) As VelratoMailboxResult(Of T)
+        Return New VelratoMailboxResult(Of T) With {.Status = "ok", .HttpStatus = raw.Status, .Value = value}
     End Function
 
-    Private Shared Function SuccessOf(Of T)(httpStatus As Integer, value As T) As SilaMailboxResult(Of T)
-        Return New SilaMailboxResult(Of T) With {.Status = "ok", .HttpStatus = httpStatus, .Value = value}
+    Private Shared Function SuccessOf(Of T)(httpStatus As Integer, value As T) As VelratoMailboxResult(Of T)
+        Return New VelratoMailboxResult(Of T) With {.Status = "ok", .HttpStatus = httpStatus, .Value = value}
     End Function
 
     ' =================================================================

@@ -27,7 +27,7 @@ Friend NotInheritable Class SilaMainDeviceAutoRepair
     Public Shared Function BuildRegistryConnection() As String
         Try
             If SilaCloudRuntime.IsOnline OrElse String.IsNullOrWhiteSpace(My.Settings.server_name) Then Return ""
-            Return (New SilaServiceConnectionConfig With {
+            Return (New VelratoServiceConnectionConfig With {
                 .ServerName = My.Settings.server_name,
                 .UserName = My.Settings.name_sa,
                 .Password = My.Settings.pas_sa,
@@ -55,7 +55,7 @@ Friend NotInheritable Class SilaMainDeviceAutoRepair
                 ' a full hour before the next one.
                 WriteLastAttempt(nowUtc)
                 _lastAttemptUtc = nowUtc
-                Dim report As SilaWebRepairReport = SilaWebAutoRepair.RunAutoRepair(companyConnection, registryConnection, "", Function(sessionCount As Integer) False, Nothing, False)
+                Dim report As VelratoWebRepairReport = SilaWebAutoRepair.RunAutoRepair(companyConnection, registryConnection, "", Function(sessionCount As Integer) False, Nothing, False)
                 Dim message As String = "إصلاح تلقائي من سيلا (رأت الخدمة رفض دخول قاعدة البيانات): " & If(report.Ok, "أُصلحت الصلاحيات وتعود الخدمة خلال دقيقة.", "اكتمل ما أمكن؛ اضغط «إصلاح تلقائي» في شاشة الجهاز الرئيسي للبقية.")
                 SilaServicePaths.WriteLog("service", "AUTO_REPAIR " & report.SummaryLine())
                 Try

@@ -13,8 +13,8 @@ Public NotInheritable Class SilaMainDeviceRepair
 
     ''' <summary>يشغّل فحوصات الرئيسي بترتيب منطقي، ويتحقق من الجاهزية بتأخّر يكفي الخدمة للخروج من الانتقال.</summary>
     Public Shared Function Run(host As ISilaMainDeviceRepairHost, questions As SilaMainDeviceRepairQuestions,
-                               progress As Action(Of String), token As System.Threading.CancellationToken) As SilaWebRepairReport
-        Dim report As New SilaWebRepairReport()
+                               progress As Action(Of String), token As System.Threading.CancellationToken) As VelratoWebRepairReport
+        Dim report As New VelratoWebRepairReport()
         ' يعرض سطر الملخص الحالي للتقرير بعد كل خطوة
         Dim last As Action =
             Sub()
@@ -32,7 +32,7 @@ Public NotInheritable Class SilaMainDeviceRepair
             End If
 
             ' 1) الإصلاح التلقائي للشركة، وتُضم خطواته إلى هذا التقرير
-            Dim repair As SilaWebRepairReport = host.RepairCompany(questions, progress)
+            Dim repair As VelratoWebRepairReport = host.RepairCompany(questions, progress)
             ' A Nothing repair report adds no steps, and the run still goes on to the service
             ' step.
             If repair IsNot Nothing Then report.Steps.AddRange(repair.Steps)
@@ -101,7 +101,7 @@ Public NotInheritable Class SilaMainDeviceRepair
         Return report
     End Function
 
-    Private Shared Function Cancelled(report As SilaWebRepairReport) As SilaWebRepairReport
+    Private Shared Function Cancelled(report As VelratoWebRepairReport) As VelratoWebRepairReport
         report.Ok = False
         ' Steps added before the cancellation stay in the report.
         report.Summary = "أُلغي «إصلاح وتشغيل»؛ ما اكتمل يبقى كما هو."
@@ -111,16 +111,16 @@ Public NotInheritable Class SilaMainDeviceRepair
     ''' <summary>يضمن الخدمة: غير مثبّتة ← يثبّت، وإلا مضبوطة لخادم آخر ← ننقلها إلى هنا بعد السؤال
     ''' (وإلا تبقى كما هي)، وإلا يحدّثها إن كان الإصدار قديمًا، وإلا يشغّلها إن كانت متوقفة.</summary>
     Private Shared Sub ServiceStep(host As ISilaMainDeviceRepairHost, questions As SilaMainDeviceRepairQuestions,
-                                   report As SilaWebRepairReport, notify As Action)
+                                   report As VelratoWebRepairReport, notify As Action)
         Dim state = host.ServiceState()
         Dim startIt As Boolean = False
-        If state = SilaServiceInstaller.ServiceState.NotInstalled Then
+        If state = VelratoServiceInstaller.ServiceState.NotInstalled Then
             ' غير مثبّتة: تثبيت
             Dim res As Integer = host.InstallService()
             ' A result of 5 is recorded as skipped, so it does not make report.Ok false. 0 is
             ' done, and any other value is failed with the installer's caption.
             report.AddStep("تثبيت «خدمات سيلا»", If(res = 5, "skipped", If(res = 0, "done", "failed")),
-                           If(res = 0, "ثُبّتت وتعمل على هذا الجهاز.", SilaServiceInstaller.ResultCaption(res)))
+                           If(res = 0, "ثُبّتت وتعمل على هذا الجهاز.", VelratoServiceInstaller.ResultCaption(res)))
         Else
             ' موجودة: هل مضبوطة لخادم SQL مختلف؟ عندها نعرض النقل بسؤال الانتقال، وإلا تبقى كما هي
             Dim other As String = host.ServiceOtherServer()
@@ -133,8 +133,8 @@ Public NotInheritable Class SilaMainDeviceRepair
             ElseIf host.ServiceOutdated() OrElse other <> "" Then
                 Dim res As Integer = host.InstallService()
                 report.AddStep("تحديث «خدمات سيلا»", If(res = 5, "skipped", If(res = 0, "done", "failed")),
-                               If(res = 0, "حُدّثت وتعمل.", SilaServiceInstaller.ResultCaption(res)))
-            ElseIf state = SilaServiceInstaller.ServiceState.Stopped Then
+                               If(res = 0, "حُدّثت وتعمل.", VelratoServiceInstaller.ResultCaption(res)))
+            ElseIf state = VelratoServiceInstaller.ServiceState.Stopped Then
                 ' (المضبوطة لخادم آخر تُعالج في حالة التحديث/النقل أعلاه)
                 If host.StartService() = "" Then
                     report.AddStep("تشغيل «خدمات سيلا»", "done", "كانت متوقفة؛ شُغّلت.")
@@ -145,12 +145,12 @@ Public NotInheritable Class SilaMainDeviceRepair
                     ' options.
                     Dim res As Integer = host.ConfigureService(startIt)
                     report.AddStep("تشغيل «خدمات سيلا»", If(res = 5, "skipped", If(res = 0, "done", "failed")),
-                                   If(res = 0, "كانت متوقفة؛ شُغّلت.", SilaServiceInstaller.ResultCaption(res)))
+                                   If(res = 0, "كانت متوقفة؛ شُغّلت.", VelratoServiceInstaller.ResultCaption(res)))
                 End If
             Else
                 ' Any state other than Stopped ends here as done, including transitional ones.
                 ' The readiness check is what waits for Running.
-                report.AddStep("«خدمات سيلا»", "done", "تعمل (" & SilaServiceInstaller.StateCaption(state) & ").")
+                report.AddStep("«خدمات سيلا»", "done", "تعمل (" & VelratoServiceInstaller.StateCaption(state) & ").")
             End If
         End If
         notify()
@@ -158,7 +158,7 @@ Public NotInheritable Class SilaMainDeviceRepair
 
     ''' <summary>ينتظر حتى يطمئن على أن السيستم يشتغل، بتأخّر يكفي الخدمة للخروج من الانتقال.
     ''' تعود بمشكلة الجاهزية الأخيرة، وإلا فارغة عند الاكتمال.</summary>
-    Private Shared Function AwaitReady(host As ISilaMainDeviceRepairHost, report As SilaWebRepairReport,
+    Private Shared Function AwaitReady(host As ISilaMainDeviceRepairHost, report As VelratoWebRepairReport,
                                        notify As Action, token As System.Threading.CancellationToken) As String
         Dim problem As String = ""
         For attempt As Integer = 1 To ReadyAttempts
@@ -181,7 +181,7 @@ Public NotInheritable Class SilaMainDeviceRepair
     ''' وإلا وصف المشكلة — حالة الخدمة إذا لم تكن تعمل، أو رسالة سيلا ويب إذا كان هو المتعثر.</summary>
     Private Shared Function ReadyProblem(host As ISilaMainDeviceRepairHost) As String
         Dim state = host.ServiceState()
-        If state = SilaServiceInstaller.ServiceState.Running Then
+        If state = VelratoServiceInstaller.ServiceState.Running Then
             If Not host.WebApplicable() Then Return ""
             ' يكفي أن ننتظر اطمئنان سيلا ويب على أنه متشغّل
             Dim st As SilaWebOneClickOutcome = host.ReadWeb()
@@ -190,7 +190,7 @@ Public NotInheritable Class SilaMainDeviceRepair
         End If
         ' Every state but Running is reported by its caption, NotInstalled and Stopped
         ' included.
-        Return "«خدمات سيلا» " & SilaServiceInstaller.StateCaption(state) & " بعد."
+        Return "«خدمات سيلا» " & VelratoServiceInstaller.StateCaption(state) & " بعد."
     End Function
 End Class
 
@@ -200,7 +200,7 @@ Friend NotInheritable Class SilaMainDeviceRepairHost
 
     Private ReadOnly company As String
     Private ReadOnly companyName, registry As String
-    Private ReadOnly oneClick As SilaWebOneClickHost
+    Private ReadOnly oneClick As VelratoWebOneClickHost
     Private ReadOnly repo As SilaWebRepository
 
     Public Sub New(companyConnection As String, name As String, registryConnection As String)
@@ -211,7 +211,7 @@ Friend NotInheritable Class SilaMainDeviceRepairHost
         ' repo is Nothing, and RunWeb and ReadWeb are only called after it returned True.
         If company.Length > 0 AndAlso SilaWebAvailability.IsAvailable Then
             repo = New SilaWebRepository(company, 0)
-            oneClick = New SilaWebOneClickHost(repo, companyName)
+            oneClick = New VelratoWebOneClickHost(repo, companyName)
         End If
     End Sub
 
@@ -219,22 +219,22 @@ Friend NotInheritable Class SilaMainDeviceRepairHost
         Return company.Length > 0
     End Function
 
-    Public Function RepairCompany(questions As SilaMainDeviceRepairQuestions, progress As Action(Of String)) As SilaWebRepairReport Implements ISilaMainDeviceRepairHost.RepairCompany
+    Public Function RepairCompany(questions As SilaMainDeviceRepairQuestions, progress As Action(Of String)) As VelratoWebRepairReport Implements ISilaMainDeviceRepairHost.RepairCompany
         ' With no questions, the repair runs without a SQL restart callback.
         Dim restartSql As Func(Of Integer, Boolean) = If(questions Is Nothing, Nothing, questions.RestartSql)
         Return SilaWebAutoRepair.RunAutoRepair(company, registry, companyName, restartSql, progress, True)
     End Function
-    Public Function ServiceState() As SilaServiceInstaller.ServiceState Implements ISilaMainDeviceRepairHost.ServiceState
-        Return SilaServiceInstaller.QueryState()
+    Public Function ServiceState() As VelratoServiceInstaller.ServiceState Implements ISilaMainDeviceRepairHost.ServiceState
+        Return VelratoServiceInstaller.QueryState()
     End Function
     Public Function ServiceOutdated() As Boolean Implements ISilaMainDeviceRepairHost.ServiceOutdated
-        Return SilaServiceInstaller.BinariesOutdated()
+        Return VelratoServiceInstaller.BinariesOutdated()
     End Function
     Public Function ServiceOtherServer() As String Implements ISilaMainDeviceRepairHost.ServiceOtherServer
         Try
             ' الخادم الذي تعمل عليه الخدمة الآن، ونقارنه بخادم هذا الجهاز:
             ' لو كانت على خادم آخر نعيد اسمه لعرض الانتقال إلى هنا
-            Dim cfg As SilaServiceConnectionConfig = SilaServiceConnectionConfig.Load()
+            Dim cfg As VelratoServiceConnectionConfig = VelratoServiceConnectionConfig.Load()
             Dim here As String = Convert.ToString(My.Settings.server_name)
             ' "" means not on another server, so an unreadable config or a blank server name
             ' never raises the move question.
@@ -261,7 +261,7 @@ Friend NotInheritable Class SilaMainDeviceRepairHost
     End Function
     Public Function InstallService() As Integer Implements ISilaMainDeviceRepairHost.InstallService
         ' تثبيت/تحديث بإذن المسؤول مع إبقاء خيارات الخدمة المحفوظة
-        Dim res As Integer = SilaServiceInstaller.RunElevated("--install-service", Nothing, KeptOptions())
+        Dim res As Integer = VelratoServiceInstaller.RunElevated("--install-service", Nothing, KeptOptions())
         ' Only a result of 0 marks this machine as the main server. The setting is saved and
         ' the shared flag set so the running session sees it at once.
         If res = 0 Then
@@ -273,12 +273,12 @@ Friend NotInheritable Class SilaMainDeviceRepairHost
     ''' <summary>كتابة إعداد الخدمة فقط (بلا تنزيل)، مع تشغيلها إن طُلب.</summary>
     Public Function ConfigureService(startIt As Boolean) As Integer Implements ISilaMainDeviceRepairHost.ConfigureService
         ' Trim drops the leading space when no option is kept.
-        Return SilaServiceInstaller.RunElevated("--configure-service", Nothing, (KeptOptions() & If(startIt, " --start-service", "")).Trim())
+        Return VelratoServiceInstaller.RunElevated("--configure-service", Nothing, (KeptOptions() & If(startIt, " --start-service", "")).Trim())
     End Function
     ''' <summary>خيارات الخدمة المحفوظة في ملف الإعداد لتبقى كما هي.</summary>
     Private Shared Function KeptOptions() As String
         Try
-            Dim existing As SilaServiceConnectionConfig = SilaServiceConnectionConfig.Load()
+            Dim existing As VelratoServiceConnectionConfig = VelratoServiceConnectionConfig.Load()
             ' Only the NoOffsite option is carried over. If the config cannot be read, the
             ' reinstall runs with no kept options.
             Return If(existing IsNot Nothing AndAlso existing.NoOffsite, "--no-offsite", "")

@@ -66,7 +66,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
                 ' assignment the raw line stays without a contribution.
                 Dim targetOutput = If(assignedOutputLineID > 0, assignedOutputLineID, If(doc.Outputs.Count = 1, doc.Outputs(0).OutputLineID, 0L))
                 If targetOutput > 0 Then
-                    InsertContribution(con, tx, invoice, sheet, New SilaManufacturingBatchContribution With {
+                    InsertContribution(con, tx, invoice, sheet, New VelratoManufacturingBatchContribution With {
                     .OutputLineID = targetOutput, .RawLineID = rawLine, .RawItemID = Convert.ToInt64(N(raw, "ItemID")),
                     .RawUnitID = Convert.ToInt64(N(raw, "UnitID")), .RawUnitFactor = N(raw, "UnitKmia", 1D), .RawStoreID = Convert.ToInt64(N(raw, "StoreID")),
                     .SlahiaDate = D(raw, "SlahiaDate"), .ActualBaseQuantity = planned, .PlannedBaseQuantity = planned, .IsManual = True})
@@ -113,7 +113,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
     End Function
 
     Private Shared Function RunDraft(connectionString As String, invoice As Long, sheet As Long, snapshot As String,
-                                     operation As Action(Of SqlConnection, SqlTransaction)) As SilaManufacturingBatchDocument
+                                     operation As Action(Of SqlConnection, SqlTransaction)) As VelratoManufacturingBatchDocument
         ' Permission is checked before either transaction path, so joining a caller transaction
         ' does not skip it.
         AuthorizeDraft()
@@ -245,7 +245,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
                     {"ExpenseAllocated", 0D}, {"CostAllocationPercent", 0D}, {"IsEntajRow", 0}, {"HideRow", 0},
                     {"MaxUnitKmia", Money(rawBase / MaxFactor(con, tx, itemID))}}, "IDNumber")
             End If
-            InsertContribution(con, tx, invoice, sheet, New SilaManufacturingBatchContribution With {
+            InsertContribution(con, tx, invoice, sheet, New VelratoManufacturingBatchContribution With {
                 .OutputLineID = output.OutputLineID, .RawLineID = rawLine, .RecipeLineID = Convert.ToInt64(N(component, "IDNumber")),
                 .RawItemID = itemID, .RawUnitID = unitID, .RawUnitFactor = rawFactor, .RawStoreID = rawStore,
                 .RecipeOutputBaseQuantity = recipeOutput, .RecipeRawQuantity = N(component, "EnterKmia"), .PlannedBaseQuantity = rawBase,

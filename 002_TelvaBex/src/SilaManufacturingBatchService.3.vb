@@ -6,10 +6,10 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
     ''' </summary>
     Public Shared Function PreviewCosts(outputs As IEnumerable(Of SilaManufacturingBatchOutput),
                                         rawLines As DataTable,
-                                        contributions As IEnumerable(Of SilaManufacturingBatchContribution),
+                                        contributions As IEnumerable(Of VelratoManufacturingBatchContribution),
                                         totalExpenses As Decimal,
                                         mode As SilaInvoiceExpenseAllocationMode,
-                                        requireComplete As Boolean) As SilaManufacturingBatchCostResult
+                                        requireComplete As Boolean) As VelratoManufacturingBatchCostResult
         If outputs Is Nothing OrElse rawLines Is Nothing OrElse contributions Is Nothing Then
             Throw New ArgumentNullException("بيانات التصنيع")
         End If
@@ -24,7 +24,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
             End If
             Return PreviewJointRawCosts(outputList, rawLines, contributions, totalExpenses)
         End If
-        Dim result As New SilaManufacturingBatchCostResult With {
+        Dim result As New VelratoManufacturingBatchCostResult With {
             .Outputs = outputList.Select(Function(output) output.Copy()).ToList(),
             .ExpenseTotal = Money(totalExpenses)
         }
@@ -142,11 +142,11 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
     ''' PreviewCosts.
     ''' </summary>
     Public Shared Function CalculateCosts(outputs As IEnumerable(Of SilaManufacturingBatchOutput),
-                                          contributions As IEnumerable(Of SilaManufacturingBatchContribution),
+                                          contributions As IEnumerable(Of VelratoManufacturingBatchContribution),
                                           rawCostDictionary As IDictionary(Of Long, Decimal),
                                           totalExpense As Decimal,
                                           mode As SilaInvoiceExpenseAllocationMode,
-                                          requireComplete As Boolean) As SilaManufacturingBatchCostResult
+                                          requireComplete As Boolean) As VelratoManufacturingBatchCostResult
         If outputs Is Nothing OrElse contributions Is Nothing OrElse rawCostDictionary Is Nothing Then
             Throw New ArgumentNullException("بيانات حساب تكلفة التصنيع")
         End If
@@ -179,7 +179,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
         Dim useSingleOutputFallback = outputList.Count = 1 AndAlso contributionList.Count = 0
         For Each rawCost In rawCostDictionary.OrderBy(Function(value) value.Key)
             If useSingleOutputFallback Then
-                contributionList.Add(New SilaManufacturingBatchContribution With {
+                contributionList.Add(New VelratoManufacturingBatchContribution With {
                     .RawLineID = rawCost.Key,
                     .OutputLineID = outputList(0).OutputLineID,
                     .ContributionID = rawCost.Key,

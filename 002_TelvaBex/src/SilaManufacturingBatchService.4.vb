@@ -2,14 +2,14 @@ Imports System.Data.SqlClient
 
 Partial Public NotInheritable Class SilaManufacturingBatchService
 
-    Public Shared Function SaveOutputs(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal invoice As Long, ByVal sheet As Long, ByVal outputs As IEnumerable(Of SilaManufacturingBatchOutput), ByVal totalExpenses As Decimal, ByVal mode As SilaInvoiceExpenseAllocationMode, ByVal requireComplete As Boolean, Optional ByVal workOrderLoading As Decimal? = Nothing) As SilaManufacturingBatchCostResult
+    Public Shared Function SaveOutputs(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal invoice As Long, ByVal sheet As Long, ByVal outputs As IEnumerable(Of SilaManufacturingBatchOutput), ByVal totalExpenses As Decimal, ByVal mode As SilaInvoiceExpenseAllocationMode, ByVal requireComplete As Boolean, Optional ByVal workOrderLoading As Decimal? = Nothing) As VelratoManufacturingBatchCostResult
         RequireTransaction(con, tx)
         ' Take the posting lock before reading the header so that every check below runs against
         ' data that cannot change until the transaction ends.
         SilaInventoryAtomicOperations.AcquireInvoicePostingLock(con, tx)
         Dim header As DataRow = ReadHeader(con, tx, invoice, sheet, True, True)
         If Not SchemaAvailable(con, tx) Then Throw New InvalidOperationException("لم يكتمل تحديث بيانات التصنيع المتعدد.")
-        Dim current As SilaManufacturingBatchDocument = Load(con, tx, invoice, sheet, True)
+        Dim current As VelratoManufacturingBatchDocument = Load(con, tx, invoice, sheet, True)
         Dim copied As List(Of SilaManufacturingBatchOutput) = outputs.Select(Function(output) output.Copy()).ToList()
 
         ' نتحقق داخل المعاملة من أن قائمة المنتجات لم تتغير منذ قراءتها.
@@ -23,13 +23,13 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
         Using writer As IDisposable = EnterBatchWriter(con, tx)
             EnsureMetadata(con, tx, invoice, sheet, mode, current.AnchorMovementID)
             EnsureLegacyContributions(con, tx, invoice, sheet, copied)
-            Dim contributions As List(Of SilaManufacturingBatchContribution) =
+            Dim contributions As List(Of VelratoManufacturingBatchContribution) =
                 Query(con, tx,
                     "SELECT * FROM dbo.TblManufacturingBatchContribution WHERE FatoraID=@invoice AND DocumentType=@sheet ORDER BY ContributionID",
                     "@invoice", invoice, "@sheet", sheet) _
                     .Rows.Cast(Of DataRow)().Select(Function(row) ReadContribution(row)).ToList()
             Dim rawItems As DataTable = ReadRaw(con, tx, invoice, sheet)
-            Dim result As SilaManufacturingBatchCostResult = PreviewCosts(copied, rawItems, contributions, totalExpenses, mode, requireComplete)
+            Dim result As VelratoManufacturingBatchCostResult = PreviewCosts(copied, rawItems, contributions, totalExpenses, mode, requireComplete)
             Dim currency As Long = CType(N(header, "CurrID", 0D), Long)
             Dim rate As Decimal = N(header, "CurrSarf", 0D)
             If currency <= 0L OrElse rate <= 0D Then Throw New InvalidOperationException("عملة المذكرة أو سعر صرفها غير صالح.")
@@ -69,7 +69,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
                 "WHERE FatoraID=@invoice AND DocumentType=@sheet AND IsEntajRow=1",
                 "@first", firstVisible, "@loading", Money(loading), "@invoice", invoice, "@sheet", sheet)
 
-            For Each contribution As SilaManufacturingBatchContribution In result.Contributions
+            For Each contribution As VelratoManufacturingBatchContribution In result.Contributions
                 ' Each contribution must still exist for this document; a row count other than one
                 ' throws inside SQL and aborts the transaction.
                 Execute(con, tx,
@@ -130,10 +130,10 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
     End Sub
 
     ' يعيد لكل منتج حساب مخزنه ومركز تكلفته وتكلفة خاماته وحصته من المصاريف.
-    Public Shared Function GetExpenseDestinations(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal outputs As IEnumerable(Of SilaManufacturingBatchOutput)) As List(Of SilaManufacturingBatchExpenseDestination)
-        Dim rows As New List(Of SilaManufacturingBatchExpenseDestination)()
+    Public Shared Function GetExpenseDestinations(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal outputs As IEnumerable(Of SilaManufacturingBatchOutput)) As List(Of VelratoManufacturingBatchExpenseDestination)
+        Dim rows As New List(Of VelratoManufacturingBatchExpenseDestination)()
         For Each output In outputs
-            rows.Add(New SilaManufacturingBatchExpenseDestination() With {
+            rows.Add(New VelratoManufacturingBatchExpenseDestination() With {
                 .OutputLineID = output.OutputLineID,
                 .StoreID = output.StoreID,
                 .TreeID = StoreAccount(con, tx, output.StoreID),

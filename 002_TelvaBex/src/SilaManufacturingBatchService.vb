@@ -48,7 +48,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
         ByVal connectionString As String,
         ByVal invoice As Long,
         ByVal sheet As Long
-    ) As SilaManufacturingBatchDocument
+    ) As VelratoManufacturingBatchDocument
         ' A display read without update locks, passed to RetryDisplayRead.
         Return SilaInvoiceDocumentPostingService.RetryDisplayRead(
             Function() Load(connectionString, Nothing, invoice, sheet, False))
@@ -60,7 +60,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
         ByVal invoice As Long,
         ByVal sheet As Long,
         Optional ByVal lockRows As Boolean = True
-    ) As SilaManufacturingBatchDocument
+    ) As VelratoManufacturingBatchDocument
         RequireTransaction(con, tx)
         ' lockRows chooses between the exclusive posting lock and the read lock, and the lock is
         ' taken before any read.
@@ -71,7 +71,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
         End If
         Dim header = ReadHeader(con, tx, invoice, sheet, False, lockRows)
         ' IsLegacy stays True unless a TblManufacturingBatch row is found below.
-        Dim result As New SilaManufacturingBatchDocument With {
+        Dim result As New VelratoManufacturingBatchDocument With {
             .FatoraID = invoice,
             .DocumentType = sheet,
             .DocumentWait = Convert.ToInt32(N(header, "DocumentWait", 1D)),
@@ -316,7 +316,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
         Optional ByVal rawStore As Long = 0,
         Optional ByVal loadRecipes As Boolean = True,
         Optional ByVal expectedSnapshot As String = Nothing
-    ) As SilaManufacturingBatchDocument
+    ) As VelratoManufacturingBatchDocument
         ' Authorization is checked before any connection is opened.
         AuthorizeDraft()
         Using con As New SqlConnection(connectionString)
@@ -342,7 +342,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
         Optional ByVal rawStore As Long = 0,
         Optional ByVal loadRecipes As Boolean = True,
         Optional ByVal expectedSnapshot As String = Nothing
-    ) As SilaManufacturingBatchDocument
+    ) As VelratoManufacturingBatchDocument
         RequireTransaction(con, tx)
         SilaInventoryAtomicOperations.AcquireInvoicePostingLock(con, tx)
         Dim header = ReadHeader(con, tx, invoice, sheet, True, True)
@@ -402,7 +402,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
         ByVal mode As SilaInvoiceExpenseAllocationMode,
         ByVal anchor As Long?,
         ByVal expectedSnapshot As String
-    ) As SilaManufacturingBatchDocument
+    ) As VelratoManufacturingBatchDocument
         ' expectedSnapshot goes to RunDraft; the inner SaveDraft call does not receive it.
         Return RunDraft(
             connectionString,
@@ -422,7 +422,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
         ByVal rawStore As Long,
         ByVal loadRecipe As Boolean,
         ByVal expectedSnapshot As String
-    ) As SilaManufacturingBatchDocument
+    ) As VelratoManufacturingBatchDocument
         Return RunDraft(
             connectionString,
             invoice,
@@ -441,7 +441,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
         ByVal rawStore As Long,
         ByVal expectedSnapshot As String,
         Optional ByVal replaceManual As Boolean = False
-    ) As SilaManufacturingBatchDocument
+    ) As VelratoManufacturingBatchDocument
         Return RunDraft(
             connectionString,
             invoice,

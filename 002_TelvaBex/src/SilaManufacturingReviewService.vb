@@ -102,10 +102,10 @@ Public NotInheritable Class SilaManufacturingReviewService
         Return table.Rows(0)
     End Function
 
-    Private Shared Function Context(header As DataRow) As SilaPermissionContext
+    Private Shared Function Context(header As DataRow) As VelratoPermissionContext
         Dim definition = SilaPermissionCatalog.Find(SilaPermissionCatalog.DocumentPermissionKey(14, "View"))
         If definition Is Nothing OrElse Number(header, "SaveUser") < 0 Then Throw New UnauthorizedAccessException("تعذر التحقق من صلاحية المصدر.")
-        Return New SilaPermissionContext With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = Number(header, "SaveUser"), .SheetID = Number(header, "DocumentType"), .StoreID = Number(header, "StoreID")}
+        Return New VelratoPermissionContext With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = Number(header, "SaveUser"), .SheetID = Number(header, "DocumentType"), .StoreID = Number(header, "StoreID")}
     End Function
 
     ''' <summary>
@@ -236,7 +236,7 @@ Public NotInheritable Class SilaManufacturingReviewService
     ''' review and the target must be positive. Nothing here commits.
     ''' </summary>
     Friend Shared Function RecordWithin(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long,
-                                        preview As SilaInventoryValuationPreview, target As Long) As SilaManufacturingReviewSource
+                                        preview As VelratoInventoryValuationPreview, target As Long) As SilaManufacturingReviewSource
         If tx Is Nothing OrElse tx.Connection IsNot con OrElse preview Is Nothing OrElse Not preview.NeedsSourceReview OrElse target <= 0 Then
             Throw New InvalidOperationException("لم يُحدد محاسب مخول للمراجعة؛ بقيت المسودة دون اعتماد أو إرسال.")
         End If

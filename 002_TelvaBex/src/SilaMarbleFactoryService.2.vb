@@ -63,13 +63,13 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
     ''' The group save and beforeCommit share one serializable transaction. If either throws, the
     ''' transaction is disposed without a commit and every write is rolled back.
     ''' </summary>
-    Public Function SaveGroup(ByVal draft As SilaMarbleGroupDraft,
-                              Optional ByVal beforeCommit As Action = Nothing) As SilaMarbleSaveResult
+    Public Function SaveGroup(ByVal draft As VelratoMarbleGroupDraft,
+                              Optional ByVal beforeCommit As Action = Nothing) As VelratoMarbleSaveResult
         Using con As SqlConnection = OpenConnection()
             Using tx As SqlTransaction = con.BeginTransaction(
                 IsolationLevel.Serializable)
 
-                Dim result As SilaMarbleSaveResult = SaveGroup(
+                Dim result As VelratoMarbleSaveResult = SaveGroup(
                     con, tx, draft)
 
                 ' This runs after all writes but before commit, so it sees the uncommitted data
@@ -91,7 +91,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
     ''' </summary>
     Public Function SaveGroup(ByVal con As SqlConnection,
                               ByVal tx As SqlTransaction,
-                              ByVal draft As SilaMarbleGroupDraft) As SilaMarbleSaveResult
+                              ByVal draft As VelratoMarbleGroupDraft) As VelratoMarbleSaveResult
         RequireTransaction(con, tx) : AssertContext()
 
         RequireFeature(con, tx)
@@ -124,7 +124,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         Dim oldIDs As HashSet(Of Guid)
 
         Dim nextVersion As Long
-        Dim result As SilaMarbleSaveResult
+        Dim result As VelratoMarbleSaveResult
         Dim foundDirectService As Boolean, hasCutWageSchema As Boolean,
             hasCut As Boolean
 
@@ -183,7 +183,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         SaveGroupRecord(
             con, tx, draft, nextVersion, existing.Rows.Count <> 0)
 
-        result = New SilaMarbleSaveResult With {
+        result = New VelratoMarbleSaveResult With {
             .GroupID = draft.GroupID,
             .Version = nextVersion,
             .MaterialLineID = draft.MaterialLineID}
@@ -206,7 +206,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
                 con, tx, draft.FatoraID, draft.SheetID)
         End If
 
-        For Each operation As SilaMarbleOperationDraft In draft.Operations
+        For Each operation As VelratoMarbleOperationDraft In draft.Operations
             Dim existingLine As DataRow = existingOperations.AsEnumerable().
                 FirstOrDefault(Function(e) CType(e("OperationID"), Guid) =
                                           operation.OperationID)
@@ -391,22 +391,22 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
     ''' sequence is treated as empty, and an empty transaction is still committed.
     ''' </summary>
     Public Function SaveGroups(
-        ByVal drafts As IEnumerable(Of SilaMarbleGroupDraft),
+        ByVal drafts As IEnumerable(Of VelratoMarbleGroupDraft),
         Optional ByVal beforeCommit As Action = Nothing
-    ) As List(Of SilaMarbleSaveResult)
+    ) As List(Of VelratoMarbleSaveResult)
         ' The drafts are materialized before the connection opens, so a failing enumeration never
         ' starts a transaction.
-        Dim all As List(Of SilaMarbleGroupDraft) =
-            If(drafts, Enumerable.Empty(Of SilaMarbleGroupDraft)()).
+        Dim all As List(Of VelratoMarbleGroupDraft) =
+            If(drafts, Enumerable.Empty(Of VelratoMarbleGroupDraft)()).
             ToList()
 
         Using con As SqlConnection = OpenConnection()
             Using tx As SqlTransaction = con.BeginTransaction(
                 IsolationLevel.Serializable)
 
-                Dim results As List(Of SilaMarbleSaveResult) =
-                    New List(Of SilaMarbleSaveResult)(all.Count)
-                For Each draft As SilaMarbleGroupDraft In all
+                Dim results As List(Of VelratoMarbleSaveResult) =
+                    New List(Of VelratoMarbleSaveResult)(all.Count)
+                For Each draft As VelratoMarbleGroupDraft In all
                     results.Add(SaveGroup(con, tx, draft))
                 Next
 
@@ -581,7 +581,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
     Private Sub UpdateMaterialLine(ByVal con As SqlConnection,
                                    ByVal tx As SqlTransaction,
                                    ByVal header As DataRow,
-                                   ByVal group As SilaMarbleGroupDraft)
+                                   ByVal group As VelratoMarbleGroupDraft)
         Dim materialLine As DataRow = ReadInvoiceLine(
             con, tx, group.FatoraID, group.SheetID,
             group.MaterialLineID.Value)
@@ -712,7 +712,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
     ''' </summary>
     Private Sub RequirePermittedServicePrice(
         ByVal con As SqlConnection, ByVal tx As SqlTransaction,
-        ByVal header As DataRow, ByVal operation As SilaMarbleOperationDraft,
+        ByVal header As DataRow, ByVal operation As VelratoMarbleOperationDraft,
         ByVal existingLine As DataRow)
 
         If SilaMarbleRuntime.CanChangeServicePrice() Then

@@ -4,7 +4,7 @@ Imports System.Globalization
 Partial Public NotInheritable Class SilaMarbleFactoryService
 
     Private Function SaveServiceInvoiceLine(con As SqlConnection, tx As SqlTransaction,
-        header As DataRow, group As SilaMarbleGroupDraft, operation As SilaMarbleOperationDraft) As Long
+        header As DataRow, group As VelratoMarbleGroupDraft, operation As VelratoMarbleOperationDraft) As Long
         Dim quantity = Quantity3(SilaMarbleMath.Quantity(operation.SalesUnit, group, operation.Edges, operation.ManualSalesQuantity))
         If quantity <= 0D Then Throw New ArgumentException("حدد الحواف أو أدخل كمية المصنعية.")
         Dim existing As DataRow = Nothing
@@ -57,7 +57,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
     End Function
 
     Private Sub ValidateOperationReferences(con As SqlConnection, tx As SqlTransaction,
-        operation As SilaMarbleOperationDraft, existing As DataRow)
+        operation As VelratoMarbleOperationDraft, existing As DataRow)
         ' Fast path for an unchanged tariff. It only re-checks that the technician account and
         ' service item still exist, and keeps the names already stored.
         If existing IsNot Nothing AndAlso L(existing, "ServiceItemID") = operation.ServiceItemID AndAlso
@@ -111,7 +111,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         End If
     End Sub
 
-    Private Sub SaveGroupRecord(con As SqlConnection, tx As SqlTransaction, group As SilaMarbleGroupDraft, version As Long, existing As Boolean)
+    Private Sub SaveGroupRecord(con As SqlConnection, tx As SqlTransaction, group As VelratoMarbleGroupDraft, version As Long, existing As Boolean)
         ' An update never changes MaterialLineID or the save stamp. Those are set only on insert.
         Dim sql = If(existing,
             "UPDATE dbo.TblMarbleGroup SET LengthCm=@length,WidthCm=@width,ThicknessCm=@thickness,PieceCount=@count," &
@@ -146,7 +146,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         If value < 0D OrElse value >= 1000000000000D Then Throw New ArgumentException("سعر بيع المصنعية غير صالح.")
     End Sub
 
-    Private Sub SaveNativeServiceSellingPrice(con As SqlConnection, tx As SqlTransaction, definition As SilaMarbleServiceDefinition)
+    Private Sub SaveNativeServiceSellingPrice(con As SqlConnection, tx As SqlTransaction, definition As VelratoMarbleServiceDefinition)
         Dim rate = Query(con, tx, "SELECT i.ItemID,c.CurrSarf FROM dbo.TblItem i WITH(UPDLOCK,HOLDLOCK) " &
             "LEFT JOIN dbo.TblCurrency c WITH(HOLDLOCK) ON c.CurrID=i.ItemCurrID " &
             "WHERE i.ItemID=@item AND TRY_CONVERT(int,i.ItemType)=1 AND ISNULL(i.Del,0)<>1", "@item", definition.ServiceItemID)
@@ -171,7 +171,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
     End Sub
 
     Private Sub SaveOperationRecord(con As SqlConnection, tx As SqlTransaction,
-        group As SilaMarbleGroupDraft, operation As SilaMarbleOperationDraft, lineID As Long, existing As Boolean, Optional category As String = Nothing)
+        group As VelratoMarbleGroupDraft, operation As VelratoMarbleOperationDraft, lineID As Long, existing As Boolean, Optional category As String = Nothing)
         Dim quantity = Quantity3(SilaMarbleMath.Quantity(operation.SalesUnit, group, operation.Edges, operation.ManualSalesQuantity))
         ' No wage quantity is kept for percentage wages or a zero rate. Otherwise it is rounded to
         ' 6 places.
@@ -219,7 +219,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         Call Execute(con, tx, sql, values)
     End Sub
 
-    Private Shared Sub ValidateGroup(group As SilaMarbleGroupDraft)
+    Private Shared Sub ValidateGroup(group As VelratoMarbleGroupDraft)
         If group Is Nothing OrElse group.GroupID = Guid.Empty OrElse group.FatoraID <= 0 OrElse group.SheetID <= 0 OrElse
            group.Operations Is Nothing Then
             Throw New ArgumentException("مجموعة المقاسات غير صحيحة.")

@@ -72,7 +72,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
             Return snapshot.Lines.Copy()
         End Using
     End Function
-    Public Function ReadInvoicePrintSnapshot(ByVal invoice As Long, ByVal sheet As Long, ByVal includeWages As Boolean, Optional ByVal includeSalePrices As Boolean = True, Optional ByVal includeImplicit As Boolean = False, Optional ByVal includeProfit As Boolean = False, Optional ByVal includeCosts As Boolean = False) As SilaMarbleInvoicePrintSnapshot
+    Public Function ReadInvoicePrintSnapshot(ByVal invoice As Long, ByVal sheet As Long, ByVal includeWages As Boolean, Optional ByVal includeSalePrices As Boolean = True, Optional ByVal includeImplicit As Boolean = False, Optional ByVal includeProfit As Boolean = False, Optional ByVal includeCosts As Boolean = False) As VelratoMarbleInvoicePrintSnapshot
         ' Rights are checked before the connection is opened. They are checked again after the
         ' reads, before commit.
         If includeWages Then RequireWagePermission()
@@ -206,7 +206,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
                 If includeProfit AndAlso Not SilaMarbleRuntime.CanViewSalePrices() Then reportProfit = Nothing
                 ' Commit happens only after every check, and the snapshot takes ownership of
                 ' output.
-                tx.Commit() : Return New SilaMarbleInvoicePrintSnapshot(output, reportHeader, recordData, accrualStatus) With {.Profit = reportProfit}
+                tx.Commit() : Return New VelratoMarbleInvoicePrintSnapshot(output, reportHeader, recordData, accrualStatus) With {.Profit = reportProfit}
             End Using
         End Using
     End Function
@@ -242,11 +242,11 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
     ''' Prices are never requested, so only the wage right is needed. Implicit columns are on, so
     ''' cut rows are included. The parts returned are copies, because the snapshot is disposed here.
     ''' </summary>
-    Public Function ReadInvoiceWagesSheet(ByVal invoice As Long, ByVal sheet As Long, ByVal technicianTreeID As Long?) As SilaMarbleInvoicePrintSnapshot
+    Public Function ReadInvoiceWagesSheet(ByVal invoice As Long, ByVal sheet As Long, ByVal technicianTreeID As Long?) As VelratoMarbleInvoicePrintSnapshot
         RequireWagePermission()
         Using snapshot = ReadInvoicePrintSnapshot(invoice, sheet, True, False, True)
             Dim output = SilaMarbleWagesSheet.BuildTable(snapshot.Lines, technicianTreeID)
-            Return New SilaMarbleInvoicePrintSnapshot(output, snapshot.Header.Copy(), snapshot.RecordData.Copy(), snapshot.JournalWitness.Copy())
+            Return New VelratoMarbleInvoicePrintSnapshot(output, snapshot.Header.Copy(), snapshot.RecordData.Copy(), snapshot.JournalWitness.Copy())
         End Using
     End Function
 End Class

@@ -94,7 +94,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         row.ImportRow(header)
         If Not row.Columns.Contains("__SilaInvoiceType") Then row.Columns.Add("__SilaInvoiceType", GetType(Long))
         row.Rows(0)("__SilaInvoiceType") = header("DocumentFormType")
-        Dim resolved As SilaPermissionContext = Nothing
+        Dim resolved As VelratoPermissionContext = Nothing
         Dim documentForm As Long = Convert.ToInt64(N(header, "DocumentFormType"))
         If Not SilaInvoicePrintRecordContext.TryCreate(row.Rows(0), invoice, sheet,
                                                       documentForm, resolved) OrElse

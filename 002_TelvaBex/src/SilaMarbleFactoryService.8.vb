@@ -193,8 +193,8 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         End Select
     End Function
 #Region "Preview, draft, permissions, and transaction guards"
-    Private Shared Function CutEstimateQuantity(cut As SilaMarbleCutWageDraft,
-                                                group As SilaMarbleGroupDraft,
+    Private Shared Function CutEstimateQuantity(cut As VelratoMarbleCutWageDraft,
+                                                group As VelratoMarbleGroupDraft,
                                                 unitReady As Boolean) As Decimal
         ' Area is 0 unless length, width and piece count are all positive.
         Dim area As Decimal = If(group.LengthCm > 0 AndAlso group.WidthCm > 0 AndAlso

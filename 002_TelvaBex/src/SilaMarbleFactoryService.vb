@@ -42,10 +42,10 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         _contextGuard = contextGuard
     End Sub
 
-    Public Function LoadCatalog(Optional includeDisabled As Boolean = False) As SilaMarbleCatalog
+    Public Function LoadCatalog(Optional includeDisabled As Boolean = False) As VelratoMarbleCatalog
         Using c = OpenConnection()
             RequireFeature(c, Nothing)
-            Dim cat As New SilaMarbleCatalog
+            Dim cat As New VelratoMarbleCatalog
             Dim ds As New DataSet
             ' The service category column is only selected when the cut-wage
             ' schema is present.
@@ -79,10 +79,10 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
                 ' A missing currency row yields a NULL rate from the LEFT JOIN. One bad
                 ' service item fails the whole load rather than being skipped.
                 If N(r, "PriceCurrencyRate") <= 0D Then Throw New InvalidOperationException("عملة صنف المصنعية أو سعر صرفها غير صالح؛ راجع بطاقة الصنف.")
-                cat.Services.Add(New SilaMarbleServiceDefinition With {.ServiceItemID = L(r, "ServiceItemID"), .ServiceName = T(r, "ServiceName"), .SalesUnit = CType(Convert.ToInt32(N(r, "SalesUnit")), SilaMarbleUnit), .SellingPrice = N(r, "SellingPrice"), .Category = If(hasCutWage AndAlso Not r.IsNull("Category"), T(r, "Category"), ""), .AddedAt = If(Not r.IsNull("AddedAt"), Convert.ToDateTime(r("AddedAt"), Globalization.CultureInfo.InvariantCulture), CType(Nothing, DateTime?)), .Enabled = B(r, "Enabled")})
+                cat.Services.Add(New VelratoMarbleServiceDefinition With {.ServiceItemID = L(r, "ServiceItemID"), .ServiceName = T(r, "ServiceName"), .SalesUnit = CType(Convert.ToInt32(N(r, "SalesUnit")), SilaMarbleUnit), .SellingPrice = N(r, "SellingPrice"), .Category = If(hasCutWage AndAlso Not r.IsNull("Category"), T(r, "Category"), ""), .AddedAt = If(Not r.IsNull("AddedAt"), Convert.ToDateTime(r("AddedAt"), Globalization.CultureInfo.InvariantCulture), CType(Nothing, DateTime?)), .Enabled = B(r, "Enabled")})
             Next
             For Each r As DataRow In ds.Tables(2).Rows
-                cat.TechnicianRates.Add(New SilaMarbleTechnicianRate With {.ServiceItemID = L(r, "ServiceItemID"), .TechnicianTreeID = L(r, "TechnicianTreeID"), .TechnicianName = T(r, "TechnicianName"), .WageUnit = CType(Convert.ToInt32(N(r, "WageUnit")), SilaMarbleUnit), .WageKind = CType(Convert.ToInt32(N(r, "WageKind")), SilaMarbleRateKind), .WageRate = N(r, "WageRate"), .Enabled = B(r, "Enabled")})
+                cat.TechnicianRates.Add(New VelratoMarbleTechnicianRate With {.ServiceItemID = L(r, "ServiceItemID"), .TechnicianTreeID = L(r, "TechnicianTreeID"), .TechnicianName = T(r, "TechnicianName"), .WageUnit = CType(Convert.ToInt32(N(r, "WageUnit")), SilaMarbleUnit), .WageKind = CType(Convert.ToInt32(N(r, "WageKind")), SilaMarbleRateKind), .WageRate = N(r, "WageRate"), .Enabled = B(r, "Enabled")})
             Next
             AssertContext() : Return cat
         End Using
@@ -91,7 +91,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
     ''' <summary>
     ''' Input and unit checks run before the permission check and before any connection opens.
     ''' </summary>
-    Public Sub SaveServiceDefinition(definition As SilaMarbleServiceDefinition)
+    Public Sub SaveServiceDefinition(definition As VelratoMarbleServiceDefinition)
         If definition Is Nothing OrElse definition.ServiceItemID <= 0 Then Throw New ArgumentException("تعريف المصنعية غير صحيح.")
         ValidateUnit(definition.SalesUnit)
         ValidateServiceSellingPrice(definition.SellingPrice)
@@ -115,7 +115,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         End Using
     End Sub
 
-    Public Sub SaveTechnicianRate(rate As SilaMarbleTechnicianRate)
+    Public Sub SaveTechnicianRate(rate As VelratoMarbleTechnicianRate)
         If rate Is Nothing OrElse rate.ServiceItemID <= 0 OrElse rate.TechnicianTreeID <= 0 Then Throw New ArgumentException("تعريف الفني غير صحيح.")
         ValidateUnit(rate.WageUnit)
         ValidateRate(rate.WageKind, rate.WageRate)
@@ -143,7 +143,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
     ''' The whole definition and its rates are saved in one serializable transaction. Any
     ''' failure leaves the old catalog untouched.
     ''' </summary>
-    Public Sub SaveDefinition(definition As SilaMarbleServiceDefinition, rates As IEnumerable(Of SilaMarbleTechnicianRate))
+    Public Sub SaveDefinition(definition As VelratoMarbleServiceDefinition, rates As IEnumerable(Of VelratoMarbleTechnicianRate))
         If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarItem", False) Then Throw New UnauthorizedAccessException("لا تملك صلاحية تعريف المصنعيات.")
         RequireWagePermission()
         If definition Is Nothing OrElse definition.ServiceItemID <= 0 OrElse rates Is Nothing Then Throw New ArgumentException("تعريف المصنعية غير صحيح.")
@@ -184,7 +184,7 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         End Using
     End Sub
 
-    Public Function LoadGroupForLine(invoice As Long, sheet As Long, lineID As Long) As SilaMarbleGroupDraft
+    Public Function LoadGroupForLine(invoice As Long, sheet As Long, lineID As Long) As VelratoMarbleGroupDraft
         If invoice <= 0 OrElse sheet <= 0 OrElse lineID <= 0 Then Throw New ArgumentException("هوية سطر الفاتورة غير صحيحة.")
         Using c = OpenConnection()
             RequireFeature(c, Nothing)
@@ -212,9 +212,9 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         End Using
     End Function
 
-    Public Function LoadGroupsForLines(invoice As Long, sheet As Long, lineIDs As IEnumerable(Of Long)) As Dictionary(Of Long, SilaMarbleGroupDraft)
+    Public Function LoadGroupsForLines(invoice As Long, sheet As Long, lineIDs As IEnumerable(Of Long)) As Dictionary(Of Long, VelratoMarbleGroupDraft)
         If invoice <= 0 OrElse sheet <= 0 Then Throw New ArgumentException("هوية سطر الفاتورة غير صحيحة.")
-        Dim result As New Dictionary(Of Long, SilaMarbleGroupDraft)
+        Dim result As New Dictionary(Of Long, VelratoMarbleGroupDraft)
         ' A null sequence is treated as empty. Zero, negative and repeated IDs are dropped, so
         ' each parameter is distinct.
         Dim ids = If(lineIDs, Enumerable.Empty(Of Long)()).Where(Function(id) id > 0).Distinct().ToList()
@@ -262,15 +262,15 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
         End Using
     End Function
 
-    Private Shared Function MapGroupRow(r As DataRow, invoice As Long, sheet As Long, operations As DataTable) As SilaMarbleGroupDraft
-        Dim group = New SilaMarbleGroupDraft With {.GroupID = CType(r("GroupID"), Guid), .FatoraID = invoice, .SheetID = sheet, .MaterialLineID = If(Not r.IsNull("MaterialLineID"), L(r, "MaterialLineID"), CType(Nothing, Long?)), .LengthCm = N(r, "LengthCm"), .WidthCm = N(r, "WidthCm"), .ThicknessCm = N(r, "ThicknessCm"), .PieceCount = N(r, "PieceCount"), .ParcelReference = T(r, "ParcelReference"), .SourceBarcodeID = L(r, "SourceBarcodeID"), .ExpectedVersion = L(r, "Version")}
+    Private Shared Function MapGroupRow(r As DataRow, invoice As Long, sheet As Long, operations As DataTable) As VelratoMarbleGroupDraft
+        Dim group = New VelratoMarbleGroupDraft With {.GroupID = CType(r("GroupID"), Guid), .FatoraID = invoice, .SheetID = sheet, .MaterialLineID = If(Not r.IsNull("MaterialLineID"), L(r, "MaterialLineID"), CType(Nothing, Long?)), .LengthCm = N(r, "LengthCm"), .WidthCm = N(r, "WidthCm"), .ThicknessCm = N(r, "ThicknessCm"), .PieceCount = N(r, "PieceCount"), .ParcelReference = T(r, "ParcelReference"), .SourceBarcodeID = L(r, "SourceBarcodeID"), .ExpectedVersion = L(r, "Version")}
         ' This is only True with a material line, and then only when the base item is type 1
         ' or both length and width are 0. For example, a 0 × 0 group on a line keeps the line
         ' quantity. A NULL BaseItemType from the LEFT JOIN falls to the size test.
         group.KeepsLineQuantity = group.MaterialLineID.HasValue AndAlso (N(r, "BaseItemType") = 1D OrElse (group.LengthCm = 0D AndAlso group.WidthCm = 0D))
         group.SketchMarkup = ReadSketch(r)
         For Each od As DataRow In operations.Rows
-            group.Operations.Add(New SilaMarbleOperationDraft With {.OperationID = CType(od("OperationID"), Guid), .InvoiceLineID = L(od, "InvoiceLineID"), .ServiceItemID = L(od, "ServiceItemID"), .ServiceName = T(od, "ServiceName"), .SalesUnit = CType(Convert.ToInt32(N(od, "SalesUnit")), SilaMarbleUnit), .Edges = CType(Convert.ToInt32(N(od, "Edges")), SilaMarbleEdges), .ManualSalesQuantity = If(Not od.IsNull("ManualSalesQuantity"), N(od, "ManualSalesQuantity"), CType(Nothing, Decimal?)), .SellingPrice = N(od, "SellingPrice"), .TechnicianTreeID = L(od, "TechnicianTreeID"), .TechnicianName = T(od, "TechnicianName"), .WageUnit = CType(Convert.ToInt32(N(od, "WageUnit")), SilaMarbleUnit), .WageKind = CType(Convert.ToInt32(N(od, "WageKind")), SilaMarbleRateKind), .WageRate = N(od, "WageRate"), .ManualWageQuantity = If(Not od.IsNull("ManualWageQuantity"), N(od, "ManualWageQuantity"), CType(Nothing, Decimal?)), .SketchMarkup = ReadSketch(od)})
+            group.Operations.Add(New VelratoMarbleOperationDraft With {.OperationID = CType(od("OperationID"), Guid), .InvoiceLineID = L(od, "InvoiceLineID"), .ServiceItemID = L(od, "ServiceItemID"), .ServiceName = T(od, "ServiceName"), .SalesUnit = CType(Convert.ToInt32(N(od, "SalesUnit")), SilaMarbleUnit), .Edges = CType(Convert.ToInt32(N(od, "Edges")), SilaMarbleEdges), .ManualSalesQuantity = If(Not od.IsNull("ManualSalesQuantity"), N(od, "ManualSalesQuantity"), CType(Nothing, Decimal?)), .SellingPrice = N(od, "SellingPrice"), .TechnicianTreeID = L(od, "TechnicianTreeID"), .TechnicianName = T(od, "TechnicianName"), .WageUnit = CType(Convert.ToInt32(N(od, "WageUnit")), SilaMarbleUnit), .WageKind = CType(Convert.ToInt32(N(od, "WageKind")), SilaMarbleRateKind), .WageRate = N(od, "WageRate"), .ManualWageQuantity = If(Not od.IsNull("ManualWageQuantity"), N(od, "ManualWageQuantity"), CType(Nothing, Decimal?)), .SketchMarkup = ReadSketch(od)})
         Next
         Return group
     End Function

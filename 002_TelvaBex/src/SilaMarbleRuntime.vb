@@ -94,7 +94,7 @@ End Class
 Public NotInheritable Class SilaMarbleCatalogCache
 
     Private Shared ReadOnly Gate As New Object()
-    Private Shared ReadOnly Entries As New Dictionary(Of String, Tuple(Of Long, DateTime, SilaMarbleCatalog))(StringComparer.Ordinal)
+    Private Shared ReadOnly Entries As New Dictionary(Of String, Tuple(Of Long, DateTime, VelratoMarbleCatalog))(StringComparer.Ordinal)
 
     Private Sub New()
     End Sub
@@ -105,9 +105,9 @@ Public NotInheritable Class SilaMarbleCatalogCache
         End SyncLock
     End Sub
 
-    Public Shared Async Function LoadAsync(connection As String, version As Long, loader As Func(Of SilaMarbleCatalog)) As Task(Of SilaMarbleCatalog)
+    Public Shared Async Function LoadAsync(connection As String, version As Long, loader As Func(Of VelratoMarbleCatalog)) As Task(Of VelratoMarbleCatalog)
         SyncLock Gate
-            Dim cached As Tuple(Of Long, DateTime, SilaMarbleCatalog) = Nothing
+            Dim cached As Tuple(Of Long, DateTime, VelratoMarbleCatalog) = Nothing
             ' A cached catalogue is reused only for the same version and within 30 seconds of
             ' loading. A version change forces a reload.
             If Entries.TryGetValue(connection, cached) AndAlso cached.Item1 = version AndAlso cached.Item2 > DateTime.UtcNow Then

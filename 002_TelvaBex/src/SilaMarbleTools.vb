@@ -118,7 +118,7 @@ Friend NotInheritable Class SilaMarbleTools
         End Try
     End Function
 
-    Private Shared Async Function LoadAdminCatalogAsync(context As MarbleToolContext, token As CancellationToken) As Task(Of SilaMarbleCatalog)
+    Private Shared Async Function LoadAdminCatalogAsync(context As MarbleToolContext, token As CancellationToken) As Task(Of VelratoMarbleCatalog)
         token.ThrowIfCancellationRequested() : AssertContext(context)
         Dim catalog = Await Task.Run(Function()
                                          Return context.Service.LoadCatalog(True)
@@ -140,7 +140,7 @@ Friend NotInheritable Class SilaMarbleTools
         End Using
     End Function
 
-    Private Shared Async Function SaveServiceAndReloadAsync(context As MarbleToolContext, definition As SilaMarbleServiceDefinition, token As CancellationToken) As Task(Of SilaMarbleCatalog)
+    Private Shared Async Function SaveServiceAndReloadAsync(context As MarbleToolContext, definition As VelratoMarbleServiceDefinition, token As CancellationToken) As Task(Of VelratoMarbleCatalog)
         ' Permission is checked on the calling thread and again on the worker right before the
         ' write, because the session can change while the task waits to run.
         RequireCatalogPermission(context)
@@ -162,7 +162,7 @@ Friend NotInheritable Class SilaMarbleTools
         Return Await LoadAdminCatalogAsync(context, token)
     End Function
 
-    Private Shared Async Function SaveRateAndReloadAsync(context As MarbleToolContext, rate As SilaMarbleTechnicianRate, token As CancellationToken) As Task(Of SilaMarbleCatalog)
+    Private Shared Async Function SaveRateAndReloadAsync(context As MarbleToolContext, rate As VelratoMarbleTechnicianRate, token As CancellationToken) As Task(Of VelratoMarbleCatalog)
         RequireCatalogPermission(context)
         RequireWagePermission(context)
         token.ThrowIfCancellationRequested()
@@ -181,7 +181,7 @@ Friend NotInheritable Class SilaMarbleTools
     ''' The light variants return the change without invalidating caches or reloading.
     ''' ShowCatalog does that once when the dialog closes, through FinishCatalogSessionAsync.
     ''' </summary>
-    Private Shared Async Function SaveServiceLightAsync(context As MarbleToolContext, definition As SilaMarbleServiceDefinition, writePrice As Boolean, token As CancellationToken) As Task(Of SilaMarbleCatalogChange)
+    Private Shared Async Function SaveServiceLightAsync(context As MarbleToolContext, definition As VelratoMarbleServiceDefinition, writePrice As Boolean, token As CancellationToken) As Task(Of VelratoMarbleCatalogChange)
         RequireCatalogPermission(context) : token.ThrowIfCancellationRequested()
         Return Await Task.Run(Function()
                                   RequireCatalogPermission(context)
@@ -189,7 +189,7 @@ Friend NotInheritable Class SilaMarbleTools
                               End Function)
     End Function
 
-    Private Shared Async Function SaveRateLightAsync(context As MarbleToolContext, rate As SilaMarbleTechnicianRate, token As CancellationToken) As Task(Of SilaMarbleCatalogChange)
+    Private Shared Async Function SaveRateLightAsync(context As MarbleToolContext, rate As VelratoMarbleTechnicianRate, token As CancellationToken) As Task(Of VelratoMarbleCatalogChange)
         RequireCatalogPermission(context) : RequireWagePermission(context) : token.ThrowIfCancellationRequested()
         Return Await Task.Run(Function()
                                   RequireCatalogPermission(context)
@@ -198,7 +198,7 @@ Friend NotInheritable Class SilaMarbleTools
                               End Function)
     End Function
 
-    Private Shared Async Function DeleteRateAsync(context As MarbleToolContext, serviceItemID As Long, technicianTreeID As Long, token As CancellationToken) As Task(Of SilaMarbleCatalogChange)
+    Private Shared Async Function DeleteRateAsync(context As MarbleToolContext, serviceItemID As Long, technicianTreeID As Long, token As CancellationToken) As Task(Of VelratoMarbleCatalogChange)
         RequireCatalogPermission(context) : RequireWagePermission(context) : token.ThrowIfCancellationRequested()
         Return Await Task.Run(Function()
                                   RequireCatalogPermission(context)
@@ -207,7 +207,7 @@ Friend NotInheritable Class SilaMarbleTools
                               End Function)
     End Function
 
-    Private Shared Async Function RemoveServiceAsync(context As MarbleToolContext, serviceItemID As Long, token As CancellationToken) As Task(Of SilaMarbleCatalogChange)
+    Private Shared Async Function RemoveServiceAsync(context As MarbleToolContext, serviceItemID As Long, token As CancellationToken) As Task(Of VelratoMarbleCatalogChange)
         RequireCatalogPermission(context) : token.ThrowIfCancellationRequested()
         Return Await Task.Run(Function()
                                   RequireCatalogPermission(context)
@@ -215,7 +215,7 @@ Friend NotInheritable Class SilaMarbleTools
                               End Function)
     End Function
 
-    Private Shared Async Function CopyRatesAsync(context As MarbleToolContext, fromServiceItemID As Long, toServiceItemID As Long, token As CancellationToken) As Task(Of SilaMarbleCatalogChange)
+    Private Shared Async Function CopyRatesAsync(context As MarbleToolContext, fromServiceItemID As Long, toServiceItemID As Long, token As CancellationToken) As Task(Of VelratoMarbleCatalogChange)
         RequireCatalogPermission(context) : RequireWagePermission(context) : token.ThrowIfCancellationRequested()
         Return Await Task.Run(Function()
                                   RequireCatalogPermission(context)
@@ -224,7 +224,7 @@ Friend NotInheritable Class SilaMarbleTools
                               End Function)
     End Function
 
-    Private Shared Async Function ReadServiceCardAsync(context As MarbleToolContext, itemID As Long, token As CancellationToken) As Task(Of SilaMarbleServiceDefinition)
+    Private Shared Async Function ReadServiceCardAsync(context As MarbleToolContext, itemID As Long, token As CancellationToken) As Task(Of VelratoMarbleServiceDefinition)
         RequireCatalogPermission(context)
         token.ThrowIfCancellationRequested()
         Dim definition = Await Task.Run(Function() context.Service.ReadServiceItemCard(itemID), token)
@@ -364,7 +364,7 @@ Friend NotInheritable Class SilaMarbleTools
                     ' The report binds to its own copy, so it does not depend on the statement
                     ' table the view keeps or replaces.
                     report.Bind(table.Copy(), header, SilaMarbleRuntime.CanViewWages())
-                    Dim numberContext = SilaNumberFormat.Capture(context.Connection)
+                    Dim numberContext = VelratoNumberFormat.Capture(context.Connection)
                     SilaNumberDisplayHooks.BindOutput(report, New SilaNumberDisplayHooks.OutputContext(numberContext, Nothing, Nothing))
                     SilaNumberDisplayHooks.PrepareBound(report)
                     report.CreateDocument()
@@ -474,7 +474,7 @@ Friend NotInheritable Class SilaMarbleTools
         End Try
     End Sub
 
-    Private Shared Function OpenDailyWage(context As MarbleToolContext, owner As Form, catalog As SilaMarbleCatalog, worker As Long) As Boolean
+    Private Shared Function OpenDailyWage(context As MarbleToolContext, owner As Form, catalog As VelratoMarbleCatalog, worker As Long) As Boolean
         Try
             RequireWagePermission(context)
             If Not SilaPermissionEvaluator.CanExecuteResource("accounting.journal", "approve", False) Then Throw New UnauthorizedAccessException("لا تملك صلاحية إثبات اليومية في القيد المالي.")

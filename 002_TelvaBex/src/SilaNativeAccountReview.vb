@@ -11,7 +11,7 @@ Friend NotInheritable Class SilaNativeAccountReview
     Private Sub New()
     End Sub
 
-    Friend Shared Function Read(context As SilaReportStudioContext, parameters As JObject, cancellation As CancellationToken) As DataTable
+    Friend Shared Function Read(context As VelratoReportStudioContext, parameters As JObject, cancellation As CancellationToken) As DataTable
         SilaReportStudioService.Demand(context)
         Dim treeId As Long
         ' NumberStyles.None accepts only plain digits, so a sign, spaces or separators fail the
@@ -87,7 +87,7 @@ Friend NotInheritable Class SilaNativeInventoryReview
     Private Sub New()
     End Sub
 
-    Friend Shared Function Read(context As SilaReportStudioContext, fromDate As Date, toDate As Date, item As Long, store As Long, cost As Long, project As Long, branch As Long, cancellation As CancellationToken) As DataTable
+    Friend Shared Function Read(context As VelratoReportStudioContext, fromDate As Date, toDate As Date, item As Long, store As Long, cost As Long, project As Long, branch As Long, cancellation As CancellationToken) As DataTable
         ' Year 9999 is refused because the query uses DATEADD(day,1,@to), which overflows after
         ' 9999-12-31. A value of 0 for item, store, cost or project means no filter.
         If fromDate.Date > toDate.Date OrElse toDate.Year = 9999 OrElse item < 0 OrElse store < 0 OrElse cost < 0 OrElse project < 0 OrElse branch < 0 Then

@@ -5,7 +5,7 @@ Friend NotInheritable Class SilaNativeInactiveAccounts
     Private Sub New()
     End Sub
 
-    Friend Shared Function Read(context As SilaReportStudioContext, parent As Long, fromDate As Date,
+    Friend Shared Function Read(context As VelratoReportStudioContext, parent As Long, fromDate As Date,
                                 toDate As Date, cost As Long?, project As Long, branch As Long,
                                 currency As Long, cancellation As CancellationToken) As DataTable
         ' Year 9999 is refused because the queries compute DATEADD(day,1,@to), which would

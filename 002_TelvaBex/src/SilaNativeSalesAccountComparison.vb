@@ -11,7 +11,7 @@ Friend NotInheritable Class SilaNativeSalesAccountComparison
     ''' Zero in cost, project, branch or currency means no filter, and negatives are refused.
     ''' Currency 0 reports base-currency amounts, any other value reports that currency's columns.
     ''' </summary>
-    Friend Shared Function Read(context As SilaReportStudioContext, fromDate As Date, toDate As Date, account As Long, cost As Long, project As Long, branch As Long, currency As Long, cancellation As Threading.CancellationToken) As System.Data.DataSet
+    Friend Shared Function Read(context As VelratoReportStudioContext, fromDate As Date, toDate As Date, account As Long, cost As Long, project As Long, branch As Long, currency As Long, cancellation As Threading.CancellationToken) As System.Data.DataSet
         If account <= 0 Then Throw New ArgumentException("مقارنة المبيعات تتطلب حسابًا محددًا.")
         ' Periods are queried as "< DATEADD(day,1,@to)", which would overflow at the last SQL
         ' date, so the whole year 9999 is refused.

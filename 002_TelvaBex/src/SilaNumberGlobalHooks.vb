@@ -18,9 +18,9 @@ Public NotInheritable Class SilaNumberGlobalHooks
 
     Private Shared _installed As Boolean
     Private Shared _branchCaptureOwner As Object
-    Private Shared _branchSession As SilaSessionContext
+    Private Shared _branchSession As VelratoSessionContext
     Private Shared _branchSource As String
-    Private Shared _branchSnapshot As SilaNumberFormat.Snapshot
+    Private Shared _branchSnapshot As VelratoNumberFormat.Snapshot
     Private Shared _branchRetryUtc As DateTime
     Private Shared _branchFormatRevision As Long
     Private Shared ReadOnly BranchSnapshotLock As New Object
@@ -64,7 +64,7 @@ Public NotInheritable Class SilaNumberGlobalHooks
     Public Shared Sub Install()
         If _installed Then Return
         _installed = True
-        AddHandler SilaNumberFormat.SettingsSaved, AddressOf BranchSettingsSaved
+        AddHandler VelratoNumberFormat.SettingsSaved, AddressOf BranchSettingsSaved
         AddHandler Application.Idle, AddressOf OnIdle
     End Sub
 
@@ -93,7 +93,7 @@ Public NotInheritable Class SilaNumberGlobalHooks
 
         ' Passed ByRef so that one idle pass captures at most once, and only when the first form
         ' that has not been seen needs a snapshot.
-        Dim passSnapshot As SilaNumberFormat.Snapshot = Nothing
+        Dim passSnapshot As VelratoNumberFormat.Snapshot = Nothing
         For Each form In Application.OpenForms.Cast(Of Form)().ToList()
             Try
                 AttachForm(form, source, passSnapshot)
@@ -106,7 +106,7 @@ Public NotInheritable Class SilaNumberGlobalHooks
     ''' Only a readable snapshot for the current branch source is kept. Bumping the revision makes
     ''' an in-flight capture discard its older result instead of overwriting this one.
     ''' </summary>
-    Private Shared Sub BranchSettingsSaved(snapshot As SilaNumberFormat.Snapshot)
+    Private Shared Sub BranchSettingsSaved(snapshot As VelratoNumberFormat.Snapshot)
         SyncLock BranchSnapshotLock
             If snapshot Is Nothing OrElse Not snapshot.IsReadable OrElse
                Not snapshot.BelongsTo(_branchSource) Then Return
@@ -115,7 +115,7 @@ Public NotInheritable Class SilaNumberGlobalHooks
         End SyncLock
     End Sub
 
-    Private Shared Sub AttachForm(form As Form, source As String, ByRef passSnapshot As SilaNumberFormat.Snapshot)
+    Private Shared Sub AttachForm(form As Form, source As String, ByRef passSnapshot As VelratoNumberFormat.Snapshot)
         If form Is Nothing OrElse form.IsDisposed OrElse Not form.IsHandleCreated Then Return
 
         ' Only touch forms belonging to this toolbox (including embedded UserControls).
@@ -127,7 +127,7 @@ Public NotInheritable Class SilaNumberGlobalHooks
         Seen.Add(form, "1")
 
         If passSnapshot Is Nothing OrElse Not passSnapshot.IsReadable Then
-            passSnapshot = SilaNumberFormat.Capture(source)
+            passSnapshot = VelratoNumberFormat.Capture(source)
         End If
         Dim snapshot = passSnapshot
         If snapshot Is Nothing OrElse Not snapshot.IsReadable Then Return
@@ -135,7 +135,7 @@ Public NotInheritable Class SilaNumberGlobalHooks
         AttachControls(form, form, source, snapshot)
     End Sub
 
-    Private Shared Sub AttachControls(owner As Form, parent As Control, source As String, snapshot As SilaNumberFormat.Snapshot)
+    Private Shared Sub AttachControls(owner As Form, parent As Control, source As String, snapshot As VelratoNumberFormat.Snapshot)
         For Each control As Control In parent.Controls
             If TypeOf control Is GridControl Then
                 For Each view As GridView In DirectCast(control, GridControl).ViewCollection.OfType(Of GridView)()
@@ -219,7 +219,7 @@ Public NotInheritable Class SilaNumberGlobalHooks
         If HideCachedBalances() Then e.DisplayText = HiddenBalanceText
     End Sub
 
-    Private Shared Sub AttachView(owner As Form, view As GridView, source As String, snapshot As SilaNumberFormat.Snapshot)
+    Private Shared Sub AttachView(owner As Form, view As GridView, source As String, snapshot As VelratoNumberFormat.Snapshot)
         Dim attached As Object = Nothing
         If SeenGrids.TryGetValue(view, attached) Then Return
         SeenGrids.Add(view, "1")
@@ -245,18 +245,18 @@ Public NotInheritable Class SilaNumberGlobalHooks
     Private NotInheritable Class EditorAttachment
         Private ReadOnly _editor As Global.DevExpress.XtraEditors.TextEdit
         Private ReadOnly _kind As SilaNumberKind
-        Private _snapshot As SilaNumberFormat.Snapshot
+        Private _snapshot As VelratoNumberFormat.Snapshot
 
         ''' <summary>
         ''' SettingsSaved is a Shared event, so this subscription keeps the attachment alive until
         ''' the editor is disposed and EditorDisposed removes all three handlers.
         ''' </summary>
-        Public Sub New(editor As Global.DevExpress.XtraEditors.TextEdit, kind As SilaNumberKind, snapshot As SilaNumberFormat.Snapshot)
+        Public Sub New(editor As Global.DevExpress.XtraEditors.TextEdit, kind As SilaNumberKind, snapshot As VelratoNumberFormat.Snapshot)
             _editor = editor
             _kind = kind
             _snapshot = snapshot
             AddHandler editor.CustomDisplayText, AddressOf DisplayText
-            AddHandler SilaNumberFormat.SettingsSaved, AddressOf SettingsSaved
+            AddHandler VelratoNumberFormat.SettingsSaved, AddressOf SettingsSaved
             AddHandler editor.Disposed, AddressOf EditorDisposed
             editor.Refresh()
         End Sub
@@ -291,7 +291,7 @@ Public NotInheritable Class SilaNumberGlobalHooks
             If _snapshot.TryFormatValue(_kind, number, formatted) Then e.DisplayText = formatted
         End Sub
 
-        Private Sub SettingsSaved(snapshot As SilaNumberFormat.Snapshot)
+        Private Sub SettingsSaved(snapshot As VelratoNumberFormat.Snapshot)
             ' Only snapshots from the same source as the one attached are accepted. Settings saved
             ' for another database are ignored.
             If snapshot Is Nothing OrElse _snapshot Is Nothing OrElse Not _snapshot.SameSourceAs(snapshot) Then Return
@@ -311,12 +311,12 @@ Public NotInheritable Class SilaNumberGlobalHooks
 
         Private Sub EditorDisposed(sender As Object, e As EventArgs)
             RemoveHandler _editor.CustomDisplayText, AddressOf DisplayText
-            RemoveHandler SilaNumberFormat.SettingsSaved, AddressOf SettingsSaved
+            RemoveHandler VelratoNumberFormat.SettingsSaved, AddressOf SettingsSaved
             RemoveHandler _editor.Disposed, AddressOf EditorDisposed
         End Sub
     End Class
 
-    Private Shared Sub AttachEditor(owner As Form, editor As Global.DevExpress.XtraEditors.TextEdit, snapshot As SilaNumberFormat.Snapshot)
+    Private Shared Sub AttachEditor(owner As Form, editor As Global.DevExpress.XtraEditors.TextEdit, snapshot As VelratoNumberFormat.Snapshot)
         Dim kind As SilaNumberKind
         ' Editors are matched to a kind by control Name through Fields. Unnamed or unlisted
         ' editors are left alone.
@@ -330,7 +330,7 @@ Public NotInheritable Class SilaNumberGlobalHooks
     ''' after Await resumes on the UI sync context, so AttachForm still runs on the UI thread.
     ''' </summary>
     Private Shared Async Sub ScanBranchForms(source As String)
-        Dim sessionContext = SilaSessionContext.Current
+        Dim sessionContext = VelratoSessionContext.Current
         Dim cancellation = SilaCompanyLinkState.TokenFor(OBJ.SQLconn)
         Dim forms As New List(Of Form)()
         ' Candidate forms are collected before the first Await, while Application.OpenForms is
@@ -346,7 +346,7 @@ Public NotInheritable Class SilaNumberGlobalHooks
         If forms.Count = 0 Then Return
 
         Dim captureOwner As Object = Nothing
-        Dim snapshot As SilaNumberFormat.Snapshot = Nothing
+        Dim snapshot As VelratoNumberFormat.Snapshot = Nothing
         Dim formatRevision As Long
         SyncLock BranchSnapshotLock
             ' A new session object or source discards the cached snapshot, the capture owner and
@@ -379,13 +379,13 @@ Public NotInheritable Class SilaNumberGlobalHooks
 
         Try
             If captureOwner IsNot Nothing Then
-                Dim captured = Await Task.Run(Function() As SilaNumberFormat.Snapshot
+                Dim captured = Await Task.Run(Function() As VelratoNumberFormat.Snapshot
                                                   SilaCompanyLinkState.GuardOperation(cancellation)
-                                                  Return SilaNumberFormat.Capture(source)
+                                                  Return VelratoNumberFormat.Capture(source)
                                               End Function)
                 ' The session or source may have changed during the Await. In that case the result
                 ' belongs to a stale branch and is dropped.
-                If Not ReferenceEquals(sessionContext, SilaSessionContext.Current) OrElse
+                If Not ReferenceEquals(sessionContext, VelratoSessionContext.Current) OrElse
                    Not String.Equals(CurrentSource(), source, StringComparison.Ordinal) Then Return
                 SyncLock BranchSnapshotLock
                     If _branchCaptureOwner IsNot captureOwner Then Return

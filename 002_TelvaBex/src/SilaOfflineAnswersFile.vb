@@ -481,7 +481,7 @@ Public NotInheritable Class SilaOfflineAnswersFile
   ''' high-water past SettledThroughSeq). "stale" = the serial is not past the last APPLIED one -
   ''' discard. "bad_format", "wrong_company", "wrong_device" and "file_altered" reject the
   ''' file.</summary>
-  Public Shared Function Apply(store As SilaOfflineStore, bytes As Byte()) As SilaOfflineAnswersApplyResult
+  Public Shared Function Apply(store As VelratoOfflineStore, bytes As Byte()) As SilaOfflineAnswersApplyResult
     Dim result As New SilaOfflineAnswersApplyResult
     Try
       result.Status = "bad_format"
@@ -641,7 +641,7 @@ Public NotInheritable Class SilaOfflineAnswersFile
 
   ''' <summary>The settlement status as of the LAST applied file for the Login display - same empty
   ''' state as at startup: "none", when no file was ever applied/the store is not provisioned.</summary>
-  Public Shared Function LastApplied(store As SilaOfflineStore) As SilaOfflineAnswersApplyResult
+  Public Shared Function LastApplied(store As VelratoOfflineStore) As SilaOfflineAnswersApplyResult
     Dim result As New SilaOfflineAnswersApplyResult With {.Status = "none"}
     Try
       Dim state As JObject = ReadStateObject(store)
@@ -762,7 +762,7 @@ Public NotInheritable Class SilaOfflineAnswersFile
   ''' Parse errors are not caught here. Each caller decides that a corrupt state file means the
   ''' empty state.
   ''' </summary>
-  Private Shared Function ReadStateObject(store As SilaOfflineStore) As JObject
+  Private Shared Function ReadStateObject(store As VelratoOfflineStore) As JObject
     If store Is Nothing Then Return Nothing
     Dim bytes As Byte() = store.ReadProtected(StateFileName)
     If bytes Is Nothing Then Return Nothing
@@ -773,7 +773,7 @@ Public NotInheritable Class SilaOfflineAnswersFile
     End Using
   End Function
 
-  Private Shared Function ReadLastSerial(store As SilaOfflineStore) As Long
+  Private Shared Function ReadLastSerial(store As VelratoOfflineStore) As Long
     Try
       Dim state As JObject = ReadStateObject(store)
       If state Is Nothing Then Return 0
@@ -789,7 +789,7 @@ Public NotInheritable Class SilaOfflineAnswersFile
 
   ''' <summary>The arbitration state - saved after a verified application: the serial later files
   ''' are checked against, the settle convoy and the held ranges.</summary>
-  Private Shared Sub WriteLastApplied(store As SilaOfflineStore,
+  Private Shared Sub WriteLastApplied(store As VelratoOfflineStore,
                                       serial As Long,
                                       settled As Long,
                                       held As List(Of Long()))

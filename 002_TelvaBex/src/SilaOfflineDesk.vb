@@ -16,7 +16,7 @@ Friend NotInheritable Class SilaOfflineDesk
     ''' <remarks>The key itself is derived by the offline store; a missing part
     ''' of the route counts as empty.</remarks>
     Public Shared Function CompanyKeyFor(server As String, database As String, companyId As String) As String
-        Return SilaOfflineStore.CompanyKey(If(server, String.Empty), If(database, String.Empty), If(companyId, String.Empty))
+        Return VelratoOfflineStore.CompanyKey(If(server, String.Empty), If(database, String.Empty), If(companyId, String.Empty))
     End Function
 
     ''' <summary>The offline company key of the company routed right now.</summary>
@@ -63,7 +63,7 @@ Friend NotInheritable Class SilaOfflineDesk
     Public Shared Function HasProvisionedStore(companyKey As String) As Boolean
         If String.IsNullOrEmpty(companyKey) OrElse String.IsNullOrEmpty(MachineHash()) Then Return False
         Try
-            Return IO.File.Exists(IO.Path.Combine(SilaOfflineStore.DefaultRoot(), companyKey, "device.dat"))
+            Return IO.File.Exists(IO.Path.Combine(VelratoOfflineStore.DefaultRoot(), companyKey, "device.dat"))
         Catch
             Return False
         End Try
@@ -73,19 +73,19 @@ Friend NotInheritable Class SilaOfflineDesk
     ''' <remarks>The store is opened under the default root and this machine's
     ''' hash. When it cannot be opened, or is not provisioned yet, nothing is
     ''' returned and <paramref name="reason"/> says why.</remarks>
-    Public Shared Function TryOpenStore(companyKey As String, ByRef reason As String) As SilaOfflineStore
-        Return TryOpenStore(SilaOfflineStore.DefaultRoot(), companyKey, reason)
+    Public Shared Function TryOpenStore(companyKey As String, ByRef reason As String) As VelratoOfflineStore
+        Return TryOpenStore(VelratoOfflineStore.DefaultRoot(), companyKey, reason)
     End Function
 
     Public Shared Function TryOpenStore(rootFolder As String, companyKey As String,
-                                        ByRef reason As String) As SilaOfflineStore
+                                        ByRef reason As String) As VelratoOfflineStore
         reason = String.Empty
         If String.IsNullOrWhiteSpace(rootFolder) OrElse String.IsNullOrEmpty(companyKey) Then
             reason = "no-company" : Return Nothing
         End If
         Dim machine = MachineHash()
         If String.IsNullOrEmpty(machine) Then reason = "machine" : Return Nothing
-        Dim opened = SilaOfflineStore.Open(rootFolder, companyKey, machine,
+        Dim opened = VelratoOfflineStore.Open(rootFolder, companyKey, machine,
             Function() DateTime.UtcNow, New SilaOfflineStoreOptions() With {.MutexWaitMs = 3000})
         If opened.Status <> SilaOfflineOpenStatus.Opened Then reason = opened.Status.ToString() : Return Nothing
         If Not opened.Store.IsProvisioned Then opened.Store.Dispose() : reason = "not-provisioned" : Return Nothing
@@ -110,7 +110,7 @@ Friend NotInheritable Class SilaOfflineDesk
             Task.Run(Sub()
                          Try
                              Dim reason As String = String.Empty
-                             Using open As SilaOfflineStore = TryOpenStore(key, reason)
+                             Using open As VelratoOfflineStore = TryOpenStore(key, reason)
                                  If open Is Nothing Then Exit Sub
                                  WriteLicenceCard(open, captured)
                                  If Not isAdministrator AndAlso Not SilaOfflineUsers.IsExcluded(open, userNo) Then
@@ -198,7 +198,7 @@ Friend NotInheritable Class SilaOfflineDesk
     ''' <summary>Write the licence card and what it carries into the store.</summary>
     ''' <remarks>When the capture carries no grant, the grant already in the store
     ''' is withdrawn.</remarks>
-    Friend Shared Sub WriteLicenceCard(store As SilaOfflineStore, capture As LicenceCardCapture)
+    Friend Shared Sub WriteLicenceCard(store As VelratoOfflineStore, capture As LicenceCardCapture)
         If store Is Nothing OrElse capture Is Nothing Then Exit Sub
         SilaOfflineLogin.RememberCompanyWithLicence(store, capture.DisplayName, capture.Server,
             capture.Database, capture.DisplayName, capture.Licence)
@@ -226,7 +226,7 @@ Friend NotInheritable Class SilaOfflineDesk
             Return Task.Run(Sub()
                                 Try
                                     Dim reason As String = String.Empty
-                                    Using open As SilaOfflineStore = TryOpenStore(key, reason)
+                                    Using open As VelratoOfflineStore = TryOpenStore(key, reason)
                                         If open Is Nothing Then Exit Sub
                                         WriteLicenceCard(open, captured)
                                     End Using
@@ -318,7 +318,7 @@ Friend NotInheritable Class SilaOfflineDesk
                     If confirmed = DateTime.MinValue OrElse confirmed = DateTime.MaxValue Then Return Nothing
                     capture.ConfirmedUtc = confirmed
                     capture.TimeSource = "licence-clock"
-                    Select Case SilaClientLicenseState.ParseLicenseKind(
+                    Select Case VelratoClientLicenseState.ParseLicenseKind(
                             If(GlobalVariables.IsModernLicense, GlobalVariables.ModernLicenseKind,
                                GlobalVariables.ActivateionType))
                         Case LicenseKind.Perpetual

@@ -24,7 +24,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
     Private _pendingCategories As New List(Of SilaDeskPendingCategory)
 
     Private Sub New(session As SilaOfflineSession, userNo As Long, rootFolder As String,
-                    companyKey As String, external As SilaOfflineStore, clockWentBack As Boolean)
+                    companyKey As String, external As VelratoOfflineStore, clockWentBack As Boolean)
         _session = session
         _userNo = userNo
         _rootFolder = rootFolder
@@ -59,14 +59,14 @@ Partial Public NotInheritable Class SilaOfflineDeskController
     Public Shared Function Open(session As SilaOfflineSession) As SilaOfflineDeskController
         If session Is Nothing Then Throw New ArgumentNullException(NameOf(session))
         Dim key As String = If(session.Company Is Nothing, String.Empty, session.Company.CompanyKey)
-        Dim controller As New SilaOfflineDeskController(session, session.UserNo, SilaOfflineStore.DefaultRoot(), key, Nothing,
+        Dim controller As New SilaOfflineDeskController(session, session.UserNo, VelratoOfflineStore.DefaultRoot(), key, Nothing,
                                              (session.Warnings And SilaOfflineSessionWarnings.ClockWentBack) <> 0)
         controller.Load()
         Return controller
     End Function
 
     '''<summary>فتحة تشغيلية فوق مخزن مفتوح بيد المستدعي.</summary>
-    Public Shared Function OpenStore(store As SilaOfflineStore, userNo As Long,
+    Public Shared Function OpenStore(store As VelratoOfflineStore, userNo As Long,
                                      Optional clockWentBack As Boolean = False) As SilaOfflineDeskController
         ' The root folder and company key stay empty because AcquireStore returns the external
         ' store before it reads them.
@@ -76,14 +76,14 @@ Partial Public NotInheritable Class SilaOfflineDeskController
     End Function
 
     Private Sub Load()
-        Dim acquired As SilaOfflineStore = Nothing
+        Dim acquired As VelratoOfflineStore = Nothing
         Try
             acquired = AcquireStore()
             If acquired Is Nothing Then
                 _status = SilaDeskOpenStatus.StoreUnavailable
                 Return
             End If
-            Dim loaded = SilaOfflineSnapshot.Load(acquired, _userNo)
+            Dim loaded = VelratoOfflineSnapshot.Load(acquired, _userNo)
             ' A snapshot saved for another user number counts as missing, the same as a failed or
             ' empty load.
             If loaded.Status <> SilaOfflineSnapshotStatus.Ok OrElse loaded.Snapshot Is Nothing OrElse
@@ -123,7 +123,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         End Get
     End Property
 
-    Public ReadOnly Property Snapshot As SilaOfflineSnapshot
+    Public ReadOnly Property Snapshot As VelratoOfflineSnapshot
         Get
             Return _snapshot
         End Get
@@ -303,7 +303,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         End Get
     End Property
 
-    Private Function AcquireStore() As SilaOfflineStore
+    Private Function AcquireStore() As VelratoOfflineStore
         SyncLock _gate
             If _disposed Then Return Nothing
             If _external IsNot Nothing Then Return _external
@@ -328,7 +328,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
                 ' An empty machine hash or company key returns Nothing without trying to open.
                 ' This covers a session with no company, which then loads as StoreUnavailable.
                 If String.IsNullOrEmpty(machineHash) OrElse String.IsNullOrEmpty(_companyKey) Then Return Nothing
-                result = SilaOfflineStore.Open(_rootFolder, _companyKey, machineHash, clock,
+                result = VelratoOfflineStore.Open(_rootFolder, _companyKey, machineHash, clock,
                                                New SilaOfflineStoreOptions With {.MutexWaitMs = 2500})
                 ' A store that opens but is not provisioned counts as unavailable. It is disposed
                 ' below, and since its status is not InUse the loop stops without retrying.

@@ -39,7 +39,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         If IsShiftMode(doc.Mode) Then Return BuildShiftBody(doc, ref, capturedUtc, localDate)
         If doc.Mode = SilaDeskMode.Transfer Then
             ' ToAccountId is 0 when the chosen cash box is the user's own.
-            Return SilaBranchReplayPayloads.BuildTransfer(New SilaBranchTransferCapture() With {
+            Return SilaBranchReplayPayloads.BuildTransfer(New VelratoBranchTransferCapture() With {
                 .SheetId = doc.SheetId, .FromAccountId = doc.AccountId,
                 .ToAccountId = If(doc.CashBoxId <> _snapshot.User.CashBoxId, doc.CashBoxId, 0L), .CurrencyId = doc.CurrencyId,
                 .Amount = Money(doc.Amount), .Discount = If(doc.Discount > 0D, Money(doc.Discount), String.Empty),
@@ -210,7 +210,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
             Return result
         End If
         Dim timer As Stopwatch = Stopwatch.StartNew()
-        Dim store As SilaOfflineStore = Nothing
+        Dim store As VelratoOfflineStore = Nothing
         Try
             store = AcquireStore()
             If store Is Nothing Then
@@ -294,7 +294,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         Return result
     End Function
 
-    Private Sub SaveCountParts(doc As SilaDeskDocument, store As SilaOfflineStore, localDate As String, result As SilaDeskSaveResult)
+    Private Sub SaveCountParts(doc As SilaDeskDocument, store As VelratoOfflineStore, localDate As String, result As SilaDeskSaveResult)
         Dim counted As New List(Of SilaDeskLine)()
         For Each ln As SilaDeskLine In doc.Lines
             If Not ln.NotCounted Then counted.Add(ln)
@@ -337,7 +337,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
     ''' may be edited. Shift entries are blocked by any later live entry; other entries are blocked
     ''' only by a later live shift entry.
     ''' </summary>
-    Private Function EditRefusal(store As SilaOfflineStore, stored As SilaOfflineStoredEntry) As String
+    Private Function EditRefusal(store As VelratoOfflineStore, stored As SilaOfflineStoredEntry) As String
         If stored.State.Voided Then Return EditVoidedLine
         If stored.Entry.UserNo <> _userNo Then Return EditNotMineLine
         If stored.State.State <> "pending" Then Return EditSentLine
@@ -349,7 +349,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         Return String.Empty
     End Function
 
-    Private Shared Function LiveEntryAfter(store As SilaOfflineStore, seq As Long, Optional shiftOnly As Boolean = False) As Boolean
+    Private Shared Function LiveEntryAfter(store As VelratoOfflineStore, seq As Long, Optional shiftOnly As Boolean = False) As Boolean
         For Each info As SilaOfflineStateInfo In store.ListStates()
             ' Voided entries and control kinds never count as later entries.
             If info.Seq > seq AndAlso Not info.Voided AndAlso Not SilaOfflineSeal.IsControlKind(info.Kind) AndAlso (Not shiftOnly OrElse IsShiftKind(info.Kind)) Then Return True
@@ -357,7 +357,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         Return False
     End Function
 
-    Private Shared Function CardIsNamed(store As SilaOfflineStore, card As SilaOfflineEntry) As Boolean
+    Private Shared Function CardIsNamed(store As VelratoOfflineStore, card As SilaOfflineEntry) As Boolean
         For Each info As SilaOfflineStateInfo In store.ListStates()
             If info.Seq > card.Seq AndAlso Not info.Voided AndAlso Not SilaOfflineSeal.IsControlKind(info.Kind) Then
                 Dim hold As SilaOfflineStoredEntry = store.ReadEntry(info.Seq)
@@ -401,7 +401,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
 
         ' The store is acquired outside the Try. A Nothing store returns before the Finally that
         ' calls ReleaseSoon.
-        Dim store As SilaOfflineStore = AcquireStore()
+        Dim store As VelratoOfflineStore = AcquireStore()
         If store Is Nothing Then
             result.Message = StoreUnavailableLine
             Return result

@@ -277,7 +277,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
     ''' <summary>
     ''' يحفظ المستند تعديلاً يحل محل حدث محفوظ على هذا الجهاز.
     ''' </summary>
-    Private Sub SaveEdit(doc As SilaDeskDocument, store As SilaOfflineStore, localDate As String, result As SilaDeskSaveResult, approve As Boolean)
+    Private Sub SaveEdit(doc As SilaDeskDocument, store As VelratoOfflineStore, localDate As String, result As SilaDeskSaveResult, approve As Boolean)
         Dim prior = store.ReadEntry(doc.EditOfSeq)
         ' The local refusal is checked only while the original is still pending and not voided. In
         ' every other case, the Replace status below decides the outcome.
@@ -324,7 +324,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         result.Number = entry.Ref
         result.Status = SilaDeskSaveStatus.Saved
         result.Message = String.Format(Globalization.CultureInfo.InvariantCulture, EditSavedFormat, entry.Ref, doc.EditOfRef)
-        If SilaOfflineStore.OwnerApprovedOf(entry.Payload) Then result.Message &= " اعتمدتَه هنا، وسيُعتمد تلقائيًا عند وصوله إلى الشركة."
+        If VelratoOfflineStore.OwnerApprovedOf(entry.Payload) Then result.Message &= " اعتمدتَه هنا، وسيُعتمد تلقائيًا عند وصوله إلى الشركة."
         ' The original's amounts are taken out and the new event's added, so the day totals count
         ' the edited document only once.
         If prior IsNot Nothing AndAlso prior.Entry IsNot Nothing Then AddToDay(prior.Entry, -1)
@@ -413,7 +413,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
     End Function
 
     ''' <summary>البطاقات المحفوظة على هذا الجهاز التي لم تصل إلى اللقطة بعد.</summary>
-    Private Sub LoadPendingCards(store As SilaOfflineStore)
+    Private Sub LoadPendingCards(store As VelratoOfflineStore)
         ' The lists are replaced, not cleared. A list returned earlier by PendingItems or
         ' PendingCategories keeps its old contents.
         _pendingParties = New List(Of SilaDeskParty)()
@@ -479,7 +479,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
     ''' <summary>الفئات التي يطابقها النص، ومعها التي تنتظر اعتمادها.</summary>
     Public Function FindCategories(text As String, limit As Integer) As List(Of SilaDeskCategoryChoice)
         Dim result As New List(Of SilaDeskCategoryChoice)()
-        Dim words = SilaOfflineSnapshot.Fold(text).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim words = VelratoOfflineSnapshot.Fold(text).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
 
         ' Pending categories always come first. The limit is checked only before each snapshot
         ' category, so pending matches alone can exceed it.
@@ -506,7 +506,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
     ''' <summary>الأصناف التي تنتظر اعتمادها ويطابقها النص.</summary>
     Private Function PendingItemMatches(text As String) As List(Of SilaSnapItem)
         Dim result As New List(Of SilaSnapItem)()
-        Dim words = SilaOfflineSnapshot.Fold(text).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim words = VelratoOfflineSnapshot.Fold(text).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
         For Each pending In _pendingItems
             If MatchesWords(words, pending.Name & " " & pending.Item.Code) Then result.Add(pending.Item)
         Next
@@ -528,23 +528,23 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         ' The duplicate-name search runs only when nothing was refused.
         If check.Refusals.Count > 0 Then Return
 
-        Dim folded = SilaOfflineSnapshot.Fold(doc.CardName)
+        Dim folded = VelratoOfflineSnapshot.Fold(doc.CardName)
         Dim exists = False
         If doc.Mode = SilaDeskMode.ItemCard Then
             ' Only the first 20 search results are compared. An exact name further down the
             ' results is not detected.
             For Each item In _snapshot.SearchItems(doc.CardName, 20)
-                If SilaOfflineSnapshot.Fold(item.Name) = folded Then exists = True : Exit For
+                If VelratoOfflineSnapshot.Fold(item.Name) = folded Then exists = True : Exit For
             Next
             ' صنف ينتظر اعتماده ويحمل الاسم نفسه يُعدّ موجوداً.
-            If PendingItemMatches(doc.CardName).Any(Function(p) SilaOfflineSnapshot.Fold(p.Name) = folded) Then exists = True
+            If PendingItemMatches(doc.CardName).Any(Function(p) VelratoOfflineSnapshot.Fold(p.Name) = folded) Then exists = True
         ElseIf doc.Mode = SilaDeskMode.CategoryCard Then
             For Each category In _snapshot.Categories
-                If SilaOfflineSnapshot.Fold(category.Name) = folded Then exists = True : Exit For
+                If VelratoOfflineSnapshot.Fold(category.Name) = folded Then exists = True : Exit For
             Next
         Else
             For Each account In _snapshot.Accounts
-                If SilaOfflineSnapshot.Fold(account.Name) = folded Then
+                If VelratoOfflineSnapshot.Fold(account.Name) = folded Then
                     ' KindMask bit 2 marks suppliers and bit 1 marks customers. A same-name
                     ' account of the other kind does not trigger the warning.
                     If (account.KindMask And If(doc.Mode = SilaDeskMode.SupplierCard, 2, 1)) <> 0 Then exists = True : Exit For

@@ -68,7 +68,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         Return PrintDefaultPrinterName
     End Function
 
-    Private Sub BuildDay(store As SilaOfflineStore)
+    Private Sub BuildDay(store As VelratoOfflineStore)
         _day = New SilaDeskDayTotals With {.HasAmounts = SeesPrices}
         _daySeqs = New HashSet(Of Long)
         _dayDate = LocalNow.Invoke().Date

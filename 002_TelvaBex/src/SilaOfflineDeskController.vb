@@ -222,7 +222,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
     Private ReadOnly _rootFolder As String
     Private ReadOnly _companyKey As String
 
-    Private ReadOnly _external As SilaOfflineStore
+    Private ReadOnly _external As VelratoOfflineStore
     Private _lease As System.Threading.Timer
     ''' <summary>
     ''' Because the field is ReadOnly, its value can only be set in a constructor of this class;
@@ -230,10 +230,10 @@ Partial Public NotInheritable Class SilaOfflineDeskController
     ''' </summary>
     Private ReadOnly _clockWentBack As Boolean
 
-    Private _store As SilaOfflineStore
+    Private _store As VelratoOfflineStore
     Private _busy As Integer
 
-    Private _snapshot As SilaOfflineSnapshot
+    Private _snapshot As VelratoOfflineSnapshot
     Private _status As SilaDeskOpenStatus
     Private _stopped As Boolean
     Private _day As SilaDeskDayTotals

@@ -18,7 +18,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
         Dim list As New List(Of SilaSnapAccount)
         Dim book = FindBook(doc.SheetId)
         If book Is Nothing Then Return list
-        Dim words = SilaOfflineSnapshot.Fold(text).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim words = VelratoOfflineSnapshot.Fold(text).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
         For Each account In _snapshot.Accounts
             ' Accounts without bit 1 of KindMask are skipped unless this is a collection or all
             ' accounts are shown.
@@ -32,7 +32,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
             ' Every folded word must appear somewhere in the folded name, number and mobile. Empty
             ' text matches every account.
             If words.Length > 0 Then
-                Dim card = SilaOfflineSnapshot.Fold(account.Name & " " & account.Number & " " & account.Mobile)
+                Dim card = VelratoOfflineSnapshot.Fold(account.Name & " " & account.Number & " " & account.Mobile)
                 Dim fits As Boolean = True
                 For Each word In words
                     If card.IndexOf(word, StringComparison.Ordinal) < 0 Then

@@ -77,14 +77,14 @@ Public NotInheritable Class SilaOfflineDeskSync
     ''' These delegates hold the default wiring. Code in the same assembly can replace them to
     ''' change how sending, folder choice and import are done.
     ''' </summary>
-    Friend Shared CycleRunner As Func(Of Task(Of SilaOfflineRunnerStatus)) = AddressOf RunShellCycle
+    Friend Shared CycleRunner As Func(Of Task(Of VelratoOfflineRunnerStatus)) = AddressOf RunShellCycle
     Friend Shared FolderMemoryPath As Func(Of String) = AddressOf DefaultMemoryPath
     Friend Shared RemovableRoots As Func(Of IEnumerable(Of String)) = AddressOf FindRemovableRoots
     Friend Shared DocumentsFolder As Func(Of String) =
         Function() System.Environment.GetFolderPath(System.Environment.SpecialFolder.MyDocuments)
     Friend Shared ImportRunner As Func(Of String, String, Long, SilaOfflineFileImportResult) = AddressOf RunImport
 
-    Public Shared Function SendLine(status As SilaOfflineRunnerStatus) As String
+    Public Shared Function SendLine(status As VelratoOfflineRunnerStatus) As String
         If status Is Nothing Then Return NoConnectionLine
         Select Case status.Result
             Case "off"
@@ -168,7 +168,7 @@ Public NotInheritable Class SilaOfflineDeskSync
         Return line
     End Function
 
-    Private Shared Function RunShellCycle() As Task(Of SilaOfflineRunnerStatus)
+    Private Shared Function RunShellCycle() As Task(Of VelratoOfflineRunnerStatus)
         Return SilaOfflineShell.EnsureAutoSync().TriggerAsync("manual", True, "send")
     End Function
 
@@ -186,10 +186,10 @@ Public NotInheritable Class SilaOfflineDeskSync
         ' Only one send runs at a time. A second call returns the busy message without
         ' starting a cycle, and the Finally block always clears the flag.
         If Interlocked.CompareExchange(_sending, 1, 0) <> 0 Then Return New SilaDeskActionResult() With {
-            .Ok = False, .Line = SilaOfflineShell.CycleMessage(New SilaOfflineRunnerStatus() With {.Result = "busy"})}
+            .Ok = False, .Line = SilaOfflineShell.CycleMessage(New VelratoOfflineRunnerStatus() With {.Result = "busy"})}
         Try
             If controller IsNot Nothing Then controller.ReleaseStore()
-            Dim status As SilaOfflineRunnerStatus = Nothing
+            Dim status As VelratoOfflineRunnerStatus = Nothing
             Try
                 status = Await CycleRunner.Invoke()
             Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
@@ -241,7 +241,7 @@ Public NotInheritable Class SilaOfflineDeskSync
     Private Shared Function DefaultMemoryPath() As String
         ' TrimEnd makes GetDirectoryName return the store root's parent and not the root
         ' itself. For example, "C:\A\Store\" becomes "C:\A\OfflineExportFolder.txt".
-        Return Path.Combine(Path.GetDirectoryName(SilaOfflineStore.DefaultRoot().TrimEnd(Path.DirectorySeparatorChar)), "OfflineExportFolder.txt")
+        Return Path.Combine(Path.GetDirectoryName(VelratoOfflineStore.DefaultRoot().TrimEnd(Path.DirectorySeparatorChar)), "OfflineExportFolder.txt")
     End Function
 
     Private Shared Function FindRemovableRoots() As IEnumerable(Of String)

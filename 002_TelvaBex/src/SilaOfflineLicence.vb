@@ -160,8 +160,8 @@ Public NotInheritable Class SilaOfflineLicence
                         env.UtcNow, env.Elapsed),
                     Function() env.AppCode,
                     Function(configuration As String, registryKey As String) _
-                        New SilaCompanyStartupIdentity(registryKey, SilaCompanyStartupIdentityStatus.EstablishedIdentity,
-                                                       New SilaCompanyBusinessIdentity(registryKey, businessId, associationId, True, businessId)),
+                        New VelratoCompanyStartupIdentity(registryKey, SilaCompanyStartupIdentityStatus.EstablishedIdentity,
+                                                       New VelratoCompanyBusinessIdentity(registryKey, businessId, associationId, True, businessId)),
                     AddressOf RefuseRegistryCapture,
                     AddressOf RefuseRegistryWrite,
                     AddressOf RefuseTransport,
@@ -218,7 +218,7 @@ Public NotInheritable Class SilaOfflineLicence
     ''' the internet.
     ''' </summary>
     Private Shared Function ClassifyLeaseDenied(session As SilaLicenseSession,
-                                                result As SilaGroupedStateResult) As SilaOfflineLicenceDecision
+                                                result As VelratoGroupedStateResult) As SilaOfflineLicenceDecision
         ' Expiry is tested before grace, so an ended subscription shows its end date even when the
         ' grace has also run out.
         Dim lease = result.DeviceLease
@@ -255,7 +255,7 @@ Public NotInheritable Class SilaOfflineLicence
     ''' except OutOfMemoryException.
     ''' </summary>
     Private Shared Function HasSavedDenial(session As SilaLicenseSession,
-                                           result As SilaGroupedStateResult) As Boolean
+                                           result As VelratoGroupedStateResult) As Boolean
         Try
             Dim lease = result.DeviceLease
             Dim context = session.CaptureWork().Context
@@ -265,7 +265,7 @@ Public NotInheritable Class SilaOfflineLicence
             End If
             Return SilaGroupedPolicy.IsDeviceLeaseUsable(
                 lease, context.CreateRequest(SilaGroupedOperation.DeviceLease, Nothing, Nothing, 0), _
-                         result.TrustedNowUtc, New List(Of SilaGroupedResponse)())
+                         result.TrustedNowUtc, New List(Of VelratoGroupedResponse)())
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Return False
         End Try
@@ -275,7 +275,7 @@ Public NotInheritable Class SilaOfflineLicence
     ''' Days left before the lease or the offline grace runs out, counted only
     ''' inside the warning window (0 outside it).
     ''' </summary>
-    Private Shared Function DaysLeftInWarning(lease As SilaGroupedResponse,
+    Private Shared Function DaysLeftInWarning(lease As VelratoGroupedResponse,
                                               trustedNowUtc As DateTime) As Integer
         Dim terms = lease.DeviceTerms
         ' The exhaustion point is the earlier of the grace end and the lease end.
@@ -397,24 +397,24 @@ Public NotInheritable Class SilaOfflineLicence
     ''' Each of these throws, so the session can never read the registry, write to it or reach the
     ''' network.
     ''' </summary>
-    Private Shared Function RefuseRegistryCapture(configuration As String, registryKey As String) As SilaCompanyBusinessIdentity
+    Private Shared Function RefuseRegistryCapture(configuration As String, registryKey As String) As VelratoCompanyBusinessIdentity
         Throw New InvalidOperationException("OFFLINE_NO_REGISTRY")
     End Function
 
     Private Shared Function RefuseRegistryWrite(configuration As String, registryKey As String, prior As Guid,
-                                                central As Guid, association As Guid) As SilaCompanyBusinessIdentity
+                                                central As Guid, association As Guid) As VelratoCompanyBusinessIdentity
         Throw New InvalidOperationException("OFFLINE_NO_REGISTRY")
     End Function
 
-    Private Shared Function RefuseTransport(request As SilaGroupedRequest, password As String,
-                                            timeout As Integer) As SilaGroupedResponse
+    Private Shared Function RefuseTransport(request As VelratoGroupedRequest, password As String,
+                                            timeout As Integer) As VelratoGroupedResponse
         Throw New InvalidOperationException("OFFLINE_NO_NETWORK")
     End Function
 
     ''' <summary>
     ''' Results are discarded; an offline evaluation publishes nothing.
     ''' </summary>
-    Private Shared Sub IgnorePublication(work As SilaLicenseWork, result As SilaGroupedStateResult)
+    Private Shared Sub IgnorePublication(work As SilaLicenseWork, result As VelratoGroupedStateResult)
     End Sub
 
 End Class

@@ -111,7 +111,7 @@ Public NotInheritable Class SilaOfflineLogin
     ''' </summary>
     ''' <exception cref="InvalidOperationException">The store is not provisioned.</exception>
     Public Shared Sub RememberCompany(
-                      ByVal store As SilaOfflineStore,
+                      ByVal store As VelratoOfflineStore,
                       ByVal displayName As String,
                       ByVal server As String,
                       ByVal database As String,
@@ -124,7 +124,7 @@ Public NotInheritable Class SilaOfflineLogin
     ''' cloud licence when <paramref name="licence"/> is provided and complete.
     ''' </summary>
     Public Shared Sub RememberCompanyWithLicence(
-                      ByVal store As SilaOfflineStore,
+                      ByVal store As VelratoOfflineStore,
                       ByVal displayName As String,
                       ByVal server As String,
                       ByVal database As String,
@@ -163,7 +163,7 @@ Public NotInheritable Class SilaOfflineLogin
     ''' The company card of this store, or nothing when there is none or it
     ''' cannot be read.
     ''' </summary>
-    Public Shared Function TryReadCompanyCard(ByVal store As SilaOfflineStore) As SilaOfflineCompanyCard
+    Public Shared Function TryReadCompanyCard(ByVal store As VelratoOfflineStore) As SilaOfflineCompanyCard
         If store Is Nothing Then Return Nothing
 
         ' The company key is the folder's name.
@@ -296,7 +296,7 @@ Public NotInheritable Class SilaOfflineLogin
     ''' <exception cref="ArgumentException">A missing store.</exception>
     ''' <exception cref="InvalidOperationException">The store is not provisioned.</exception>
     Public Shared Sub RecordLicenceGrant(
-                      ByVal store As SilaOfflineStore,
+                      ByVal store As VelratoOfflineStore,
                       ByVal licence As SilaOfflineLicenceFacts,
                       ByVal confirmedUtc As Date,
                       ByVal timeSource As String,
@@ -362,7 +362,7 @@ Public NotInheritable Class SilaOfflineLogin
     ''' Withdraws the grant by overwriting the grant file with state
     ''' <c>none</c>, never by deleting it.
     ''' </summary>
-    Public Shared Sub WithdrawLicenceGrant(ByVal store As SilaOfflineStore)
+    Public Shared Sub WithdrawLicenceGrant(ByVal store As VelratoOfflineStore)
         If store Is Nothing Then Throw New ArgumentException("store")
         If Not store.IsProvisioned Then Throw New InvalidOperationException("The store is not provisioned.")
 
@@ -384,7 +384,7 @@ Public NotInheritable Class SilaOfflineLogin
     ''' <paramref name="nowUtc"/> (or the newest entry's capture time), never
     ''' beyond the grant's confirmation plus its block days and never back.
     ''' </summary>
-    Public Shared Sub MarkLicenceSeen(ByVal store As SilaOfflineStore, ByVal nowUtc As Date)
+    Public Shared Sub MarkLicenceSeen(ByVal store As VelratoOfflineStore, ByVal nowUtc As Date)
         Try
             ' Every failure is swallowed, so a sign-in never fails because of the licence files.
             If store Is Nothing OrElse Not store.IsProvisioned Then Return        'never blocks anything
@@ -419,7 +419,7 @@ Public NotInheritable Class SilaOfflineLogin
         End Try
     End Sub
 
-    Private Shared Sub WriteSeen(ByVal store As SilaOfflineStore, ByVal utc As Date)
+    Private Shared Sub WriteSeen(ByVal store As VelratoOfflineStore, ByVal utc As Date)
         Dim seen As New JObject()
         seen("v") = New JValue(1L)
         seen("company_key") = New JValue(Path.GetFileName(store.Folder))
@@ -506,7 +506,7 @@ Public NotInheritable Class SilaOfflineLogin
     ''' </summary>
     ''' <exception cref="ArgumentException">A missing store.</exception>
     ''' <exception cref="InvalidOperationException">The store is not provisioned.</exception>
-    Public Shared Sub RecordLicenceAnswers(ByVal store As SilaOfflineStore, ByVal answers As IDictionary(Of String, Boolean))
+    Public Shared Sub RecordLicenceAnswers(ByVal store As VelratoOfflineStore, ByVal answers As IDictionary(Of String, Boolean))
         If store Is Nothing Then Throw New ArgumentException("store")
         If Not store.IsProvisioned Then Throw New InvalidOperationException("The store is not provisioned.")
         ' An empty or oversized set returns before anything is written, so the previous answers
@@ -590,7 +590,7 @@ Public NotInheritable Class SilaOfflineLogin
     ''' number, a missing user name, or a missing password.</exception>
     ''' <exception cref="InvalidOperationException">The store is not provisioned.</exception>
     Public Shared Sub RefreshVerifier(
-                      ByVal store As SilaOfflineStore,
+                      ByVal store As VelratoOfflineStore,
                       ByVal userNo As Long,
                       ByVal userName As String,
                       ByVal password As String,
@@ -615,7 +615,7 @@ Public NotInheritable Class SilaOfflineLogin
         ' The verifier is bound to the context of company folder name, user number and device key,
         ' with 210000 iterations. TrySignIn and PrepareVerifier rebuild that context from the same
         ' three values, so all of them must change together.
-        Dim verifier As SilaOfflineVerifier = SilaOfflineCrypto.CreateVerifier(
+        Dim verifier As VelratoOfflineVerifier = SilaOfflineCrypto.CreateVerifier(
                                                    password, ContextFor(store, userNo, device.DeviceKey),
                                                    210000)
 
@@ -646,7 +646,7 @@ Public NotInheritable Class SilaOfflineLogin
     ''' <exception cref="ArgumentException">A missing store or user no.</exception>
     ''' <exception cref="InvalidOperationException">The store is not provisioned.</exception>
     Public Shared Function PrepareVerifier(
-                      ByVal store As SilaOfflineStore,
+                      ByVal store As VelratoOfflineStore,
                       ByVal userNo As Long,
                       ByVal userName As String,
                       ByVal password As String,
@@ -666,7 +666,7 @@ Public NotInheritable Class SilaOfflineLogin
         Dim device As SilaOfflineDeviceInfo = store.Device
         Dim existing As UserRecord = TryReadUser(store, userNo)
         Dim context() As Byte = ContextFor(store, userNo, device.DeviceKey)
-        Dim verifier As SilaOfflineVerifier
+        Dim verifier As VelratoOfflineVerifier
         Dim result As String
 
         ' A password the existing verifier already accepts keeps its salt and hash, so no new
@@ -702,7 +702,7 @@ Public NotInheritable Class SilaOfflineLogin
     ''' Removes a user's verifier and lock file. True when a verifier was
     ''' there.
     ''' </summary>
-    Public Shared Function RemoveUser(ByVal store As SilaOfflineStore, ByVal userNo As Long) As Boolean
+    Public Shared Function RemoveUser(ByVal store As VelratoOfflineStore, ByVal userNo As Long) As Boolean
         If store Is Nothing Then Throw New ArgumentException("store")
         If userNo <= 0 Then Return False
 
@@ -719,7 +719,7 @@ Public NotInheritable Class SilaOfflineLogin
 
     ''' <summary>Every user of this machine with an offline login file, by user
     ''' number, sorted.</summary>
-    Public Shared Function ListUserNumbers(ByVal store As SilaOfflineStore) As List(Of Long)
+    Public Shared Function ListUserNumbers(ByVal store As VelratoOfflineStore) As List(Of Long)
         Dim numbers As New List(Of Long)
         If store Is Nothing Then Return numbers
 
@@ -736,7 +736,7 @@ Public NotInheritable Class SilaOfflineLogin
 
     ''' <summary>Every user of this machine with a readable login file, sorted
     ''' by user name. A user whose file cannot be read is left out.</summary>
-    Public Shared Function ListUsers(ByVal store As SilaOfflineStore) As List(Of SilaOfflineLoginUser)
+    Public Shared Function ListUsers(ByVal store As VelratoOfflineStore) As List(Of SilaOfflineLoginUser)
         Dim users As New List(Of SilaOfflineLoginUser)
         If store Is Nothing Then Return users
 
@@ -769,7 +769,7 @@ Public NotInheritable Class SilaOfflineLogin
     ''' True when the user's login file records that the user last signed in
     ''' online on this machine.
     ''' </summary>
-    Public Shared Function SignedInOnlineHere(ByVal store As SilaOfflineStore, ByVal userNo As Long) As Boolean
+    Public Shared Function SignedInOnlineHere(ByVal store As VelratoOfflineStore, ByVal userNo As Long) As Boolean
         If store Is Nothing OrElse userNo <= 0 Then Return False
 
         Dim record As UserRecord = TryReadUser(store, userNo)
@@ -777,14 +777,14 @@ Public NotInheritable Class SilaOfflineLogin
     End Function
 
     ''' <summary>The user's verifier file exists.</summary>
-    Public Shared Function HasUser(ByVal store As SilaOfflineStore, ByVal userNo As Long) As Boolean
+    Public Shared Function HasUser(ByVal store As VelratoOfflineStore, ByVal userNo As Long) As Boolean
         If store Is Nothing OrElse userNo <= 0 Then Return False
 
         Return File.Exists(Path.Combine(store.Folder, UserFileName(userNo).Replace("/"c, "\"c)))
 
     End Function
 
-    Private Shared Function ContextFor(ByVal store As SilaOfflineStore, ByVal userNo As Long, ByVal deviceKey As String) As Byte()
+    Private Shared Function ContextFor(ByVal store As VelratoOfflineStore, ByVal userNo As Long, ByVal deviceKey As String) As Byte()
         Return SilaOfflineCrypto.BuildContext(Path.GetFileName(store.Folder), userNo, deviceKey)         'company folder, user and device
     End Function
 
@@ -802,7 +802,7 @@ Public NotInheritable Class SilaOfflineLogin
     ''' Remembers the latest moment a login was seen, so a later sign-in can
     ''' tell a clock that went back.
     ''' </summary>
-    Private Shared Sub RememberClock(ByVal store As SilaOfflineStore, ByVal utc As Date)
+    Private Shared Sub RememberClock(ByVal store As VelratoOfflineStore, ByVal utc As Date)
         ' The mark only ever moves forward. A sign-in made on a clock that went back never lowers
         ' it.
         If utc <= KnownClock(store) Then Return
@@ -815,7 +815,7 @@ Public NotInheritable Class SilaOfflineLogin
 
     ''' <summary>The latest clock this machine has recorded, or
     ''' <c>Date.MinValue</c> when none can be read.</summary>
-    Private Shared Function KnownClock(ByVal store As SilaOfflineStore) As Date
+    Private Shared Function KnownClock(ByVal store As VelratoOfflineStore) As Date
         Try
             Dim raw() As Byte = store.ReadProtected(ClockMarkName)
             ' Nothing for a Date is Date.MinValue, which callers read as "no known clock".
@@ -834,7 +834,7 @@ Public NotInheritable Class SilaOfflineLogin
     ''' days since the last online sign-in.
     ''' </summary>
     Public Shared Function TrySignIn(
-                      ByVal store As SilaOfflineStore,
+                      ByVal store As VelratoOfflineStore,
                       ByVal userNameOrNo As String,
                       ByVal password As String,
                       ByVal nowUtc As Date,
@@ -879,7 +879,7 @@ Public NotInheritable Class SilaOfflineLogin
         ' as a wrong password.
         If record Is Nothing Then         'user unknown
             'an unknown user costs the same verification work as a known one
-            Dim dummy As SilaOfflineVerifier = New SilaOfflineVerifier()
+            Dim dummy As VelratoOfflineVerifier = New VelratoOfflineVerifier()
             dummy.Iterations = 210000
             dummy.Salt = SilaOfflineCrypto.RandomBytes(16)
             dummy.Hash = SilaOfflineCrypto.RandomBytes(32)
@@ -1013,7 +1013,7 @@ Public NotInheritable Class SilaOfflineLogin
     ''' for the last online sign-in in the clock and day checks.
     ''' </summary>
     Public Shared Function TrySignInAdministrator(
-                      ByVal store As SilaOfflineStore,
+                      ByVal store As VelratoOfflineStore,
                       ByVal credential As String,
                       ByVal credentialCheck As Func(Of String, Boolean),
                       ByVal lastConfirmedUtc As Date,
@@ -1141,7 +1141,7 @@ Public NotInheritable Class SilaOfflineLogin
     End Function
 
     Private Shared Function BuildSession(
-                             ByVal store As SilaOfflineStore,
+                             ByVal store As VelratoOfflineStore,
                              ByVal device As SilaOfflineDeviceInfo,
                              ByVal user As UserRecord,
                              ByVal nowUtc As Date,
@@ -1174,7 +1174,7 @@ Public NotInheritable Class SilaOfflineLogin
 
     ''' <summary>A user's record or nothing. A file that cannot be read as the
     ''' user's record is moved aside.</summary>
-    Private Shared Function TryReadUser(ByVal store As SilaOfflineStore, ByVal userNo As Long) As UserRecord
+    Private Shared Function TryReadUser(ByVal store As VelratoOfflineStore, ByVal userNo As Long) As UserRecord
         Dim raw() As Byte = store.ReadProtected(UserFileName(userNo))
         If raw Is Nothing Then Return Nothing
 
@@ -1194,7 +1194,7 @@ Public NotInheritable Class SilaOfflineLogin
 
     ''' <summary>The user of an input: a user number or the user's name. A
     ''' name shared by two users resolves to nobody.</summary>
-    Private Shared Function ResolveUser(ByVal store As SilaOfflineStore, ByVal input As String) As UserRecord
+    Private Shared Function ResolveUser(ByVal store As VelratoOfflineStore, ByVal input As String) As UserRecord
         Dim number As Long
         ' Digit-only input is looked up only as a user number, never as a name. NumberStyles.None
         ' allows no sign, spaces or separators. An input of "0" is not a valid number here and
@@ -1234,7 +1234,7 @@ Public NotInheritable Class SilaOfflineLogin
         Return existing
     End Function
 
-    Private Shared Function ListLoginFiles(ByVal store As SilaOfflineStore) As String()
+    Private Shared Function ListLoginFiles(ByVal store As VelratoOfflineStore) As String()
         Dim folder As String = Path.Combine(store.Folder, "login")
         If Not Directory.Exists(folder) Then Return New String() {}
 
@@ -1255,11 +1255,11 @@ Public NotInheritable Class SilaOfflineLogin
         Return note
     End Function
 
-    Private Shared Sub WriteLock(ByVal store As SilaOfflineStore, ByVal userNo As Long, ByVal state As LockState)
+    Private Shared Sub WriteLock(ByVal store As VelratoOfflineStore, ByVal userNo As Long, ByVal state As LockState)
         store.WriteProtected(LockFileName(userNo), PlainJson(LockJObject(userNo, state)))
     End Sub
 
-    Private Shared Sub ClearLock(ByVal store As SilaOfflineStore, ByVal userNo As Long)
+    Private Shared Sub ClearLock(ByVal store As VelratoOfflineStore, ByVal userNo As Long)
         Try
             ' Clearing writes an empty state rather than deleting the file.
             store.WriteProtected(LockFileName(userNo), PlainJson(LockJObject(userNo, New LockState())))
@@ -1275,7 +1275,7 @@ Public NotInheritable Class SilaOfflineLogin
 
     ''' <summary>The current lock state; a missing or unreadable lock file is
     ''' an empty state.</summary>
-    Private Shared Function ReadLock(ByVal store As SilaOfflineStore, ByVal userNo As Long) As LockState
+    Private Shared Function ReadLock(ByVal store As VelratoOfflineStore, ByVal userNo As Long) As LockState
         Dim raw0() As Byte = store.ReadProtected(LockFileName(userNo))
 
         If raw0 Is Nothing Then
@@ -1306,7 +1306,7 @@ Public NotInheritable Class SilaOfflineLogin
         End Try
     End Function
 
-    Private Shared Function CountWrong(ByVal store As SilaOfflineStore, ByVal userNo As Long) As Integer
+    Private Shared Function CountWrong(ByVal store As VelratoOfflineStore, ByVal userNo As Long) As Integer
         Return ReadLock(store, userNo).WrongCount
     End Function
 
@@ -1325,7 +1325,7 @@ Public NotInheritable Class SilaOfflineLogin
 
     ''' <summary>Moves a file that no login decision should read again into
     ''' the <c>corrupt</c> folder under a unique name.</summary>
-    Private Shared Sub MoveAside(ByVal store As SilaOfflineStore, ByVal protectedName As String)
+    Private Shared Sub MoveAside(ByVal store As VelratoOfflineStore, ByVal protectedName As String)
         Try
             Dim filePath As String = Path.Combine(store.Folder, protectedName.Replace("/"c, "\"c))
             If Not File.Exists(filePath) Then Return
@@ -1410,7 +1410,7 @@ Public NotInheritable Class SilaOfflineLogin
         Public UserNo As Long
         Public UserName As String = String.Empty
         Public PermissionsStamp As String = String.Empty
-        Public Verifier As SilaOfflineVerifier
+        Public Verifier As VelratoOfflineVerifier
         Public CreatedUtc As Date
         Public LastOnlineUtc As Date
 
@@ -1435,7 +1435,7 @@ Public NotInheritable Class SilaOfflineLogin
         ''' </summary>
         Public Shared Function FromJObject(ByVal o As JObject) As UserRecord
             If o.Value(Of Long)("v") <> 1L Then Return Nothing
-            Dim verifier As SilaOfflineVerifier = Nothing
+            Dim verifier As VelratoOfflineVerifier = Nothing
             Dim verifyRaw() As Byte = Nothing
             Dim verifyString As String = o.Value(Of String)("verifier")
             ' An empty verifier makes the whole record unreadable.
@@ -1447,7 +1447,7 @@ Public NotInheritable Class SilaOfflineLogin
                 Return Nothing
             End Try
 
-            If Not SilaOfflineVerifier.TryParse(verifyRaw, verifier) Then Return Nothing
+            If Not VelratoOfflineVerifier.TryParse(verifyRaw, verifier) Then Return Nothing
 
             Dim record As New UserRecord()
             record.UserNo = o.Value(Of Long)("user_no")

@@ -3,7 +3,7 @@ Option Explicit On
 
 Public NotInheritable Class SilaOfflineOpenResult
     Public Property Status As SilaOfflineOpenStatus
-    Public Property Store As SilaOfflineStore
+    Public Property Store As VelratoOfflineStore
     Public Property CorruptMoved As Integer
     Public Property GapsFilled As Integer
     Public Property StatesRebuilt As Integer

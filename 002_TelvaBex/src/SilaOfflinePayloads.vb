@@ -1660,7 +1660,7 @@ Public NotInheritable Class SilaOfflinePayloads
     ''' line-id uniqueness check; a line referenced by ref needs no item or
     ''' unit id.
     ''' </summary>
-    Public Shared Function ValidateManufacturing(model As SilaOfflineManufacturingCapture) As List(Of String)
+    Public Shared Function ValidateManufacturing(model As VelratoOfflineManufacturingCapture) As List(Of String)
         Dim problems As New List(Of String)()
         ' A manufacturing document needs its sheet id, and the body always writes it.
         If model.SheetId <= 0 Then problems.Add("sheet_id:WEB_ID_REQUIRED")
@@ -1697,7 +1697,7 @@ Public NotInheritable Class SilaOfflinePayloads
         Return problems
     End Function
 
-    Public Shared Function ManufacturingBody(model As SilaOfflineManufacturingCapture, withOffline As Boolean) As JObject
+    Public Shared Function ManufacturingBody(model As VelratoOfflineManufacturingCapture, withOffline As Boolean) As JObject
         Dim body As New JObject()
         body("version") = "1"
         body("sheet_id") = model.SheetId
@@ -1826,7 +1826,7 @@ Public NotInheritable Class SilaOfflinePayloads
         j("unit_line_id") = unitLineId
     End Sub
 
-    Public Shared Function BuildManufacturing(model As SilaOfflineManufacturingCapture) As String
+    Public Shared Function BuildManufacturing(model As VelratoOfflineManufacturingCapture) As String
         Return SilaOfflineCanonicalJson.Write(ManufacturingBody(model, True))
     End Function
 

@@ -13,8 +13,8 @@ Public NotInheritable Class SilaOfflinePricing
     ''' </summary>
     Private Shared Function Unknown(reason As String,
                                      Optional free As Boolean = False,
-                                     Optional hidden As Boolean = False) As SilaOfflinePrice
-        Return New SilaOfflinePrice With {
+                                     Optional hidden As Boolean = False) As VelratoOfflinePrice
+        Return New VelratoOfflinePrice With {
             .Status = SilaOfflinePriceStatus.Unknown,
             .Reason = reason,
             .AcceptsAnyPrice = free,
@@ -46,7 +46,7 @@ Public NotInheritable Class SilaOfflinePricing
     ''' Returns the rate for the document, or Nothing when it cannot be decided. The base currency
     ''' is always 1, and any other typed rate for it is rejected.
     ''' </summary>
-    Public Shared Function DocumentRate(snapshot As SilaOfflineSnapshot,
+    Public Shared Function DocumentRate(snapshot As VelratoOfflineSnapshot,
                                         currencyId As Integer,
                                         typedRate As Decimal?) As Decimal?
         Dim source = snapshot.FindCurrency(currencyId)
@@ -75,14 +75,14 @@ Public NotInheritable Class SilaOfflinePricing
     ''' price. Checks run item, unit, kind 10, price right, book, rate, customer, so the reason
     ''' reported is the first failure in that order.
     ''' </summary>
-    Private Shared Function PurchaseOrStockPrice(snapshot As SilaOfflineSnapshot,
+    Private Shared Function PurchaseOrStockPrice(snapshot As VelratoOfflineSnapshot,
                                                  kind As Integer,
                                                  sheetId As Long,
                                                  customerId As Long,
                                                  itemId As Integer,
                                                  unitId As Integer,
                                                  currencyId As Integer,
-                                                 typedRate As Decimal?) As SilaOfflinePrice
+                                                 typedRate As Decimal?) As VelratoOfflinePrice
         Dim item = snapshot.FindItem(itemId)
         If item Is Nothing Then Return Unknown("item")
 
@@ -245,7 +245,7 @@ Public NotInheritable Class SilaOfflinePricing
         ' A zero result lets the user enter any price rather than locking the line at 0.
         If finished = 0D Then free = True
 
-        Return New SilaOfflinePrice With {
+        Return New VelratoOfflinePrice With {
             .Status = SilaOfflinePriceStatus.Known,
             .Price = finished,
             .PriceType = If(costMode, 3, priceType),
@@ -261,13 +261,13 @@ Public NotInheritable Class SilaOfflinePricing
     ''' three places with midpoints to even. Example: SarJ 2.5, factor 12, rate 3.75 gives 30 / 3.75
     ''' = 8.000.
     ''' </summary>
-    Private Shared Function OldSaleArithmetic(snapshot As SilaOfflineSnapshot,
+    Private Shared Function OldSaleArithmetic(snapshot As VelratoOfflineSnapshot,
                                               priceType As Integer,
                                               markup As Decimal,
                                               item As SilaSnapItem,
                                               unit As SilaSnapUnit,
                                               rate As Decimal,
-                                              free As Boolean) As SilaOfflinePrice
+                                              free As Boolean) As VelratoOfflinePrice
         Dim baseValue As Decimal
 
         If priceType = 0 Then
@@ -283,7 +283,7 @@ Public NotInheritable Class SilaOfflinePricing
                                                   markup, snapshot.Settings.AllowTaqreep)
         If price = 0D Then free = True
 
-        Return New SilaOfflinePrice With {
+        Return New VelratoOfflinePrice With {
             .Status = SilaOfflinePriceStatus.Known,
             .Price = price,
             .PriceType = priceType,
@@ -306,7 +306,7 @@ Public NotInheritable Class SilaOfflinePricing
     ''' follow the same precedence as ScreenTypeAndMarkup. Type 3 and types outside 0 to 4 are not
     ''' decided.
     ''' </summary>
-    Private Shared Function ScreenPrice(snapshot As SilaOfflineSnapshot,
+    Private Shared Function ScreenPrice(snapshot As VelratoOfflineSnapshot,
                                         kind As Integer,
                                         book As SilaSnapBook,
                                         customerId As Long,
@@ -314,7 +314,7 @@ Public NotInheritable Class SilaOfflinePricing
                                         unit As SilaSnapUnit,
                                         currencyId As Integer,
                                         rate As Decimal,
-                                        free As Boolean) As SilaOfflinePrice
+                                        free As Boolean) As VelratoOfflinePrice
         Dim customer As SilaSnapAccount = Nothing
         If customerId > 0 Then
             customer = snapshot.FindAccount(customerId)
@@ -358,7 +358,7 @@ Public NotInheritable Class SilaOfflinePricing
     ''' Same precedence as ScreenPrice, but reports type and markup through ByRef and returns
     ''' whether the type is allowed. Keep the two in step.
     ''' </summary>
-    Private Shared Function ScreenTypeAndMarkup(snapshot As SilaOfflineSnapshot,
+    Private Shared Function ScreenTypeAndMarkup(snapshot As VelratoOfflineSnapshot,
                                                 book As SilaSnapBook,
                                                 account As SilaSnapAccount,
                                                 ByRef priceType As Integer,
@@ -392,7 +392,7 @@ Public NotInheritable Class SilaOfflinePricing
     ''' document is in the item currency at a rate other than 1. False when the item has no
     ''' currency; Nothing when its currency is missing from the snapshot.
     ''' </summary>
-    Private Shared Function ConvertsItemCurrency(snapshot As SilaOfflineSnapshot,
+    Private Shared Function ConvertsItemCurrency(snapshot As VelratoOfflineSnapshot,
                                                  item As SilaSnapItem,
                                                  currencyId As Integer,
                                                  rate As Decimal) As Boolean?
@@ -410,7 +410,7 @@ Public NotInheritable Class SilaOfflinePricing
     ''' document rate, e.g. 10 * 1 / 3.75 = 2.6667, rounded to 2.667. There is no conversion when
     ''' the document is in the item currency.
     ''' </summary>
-    Private Shared Function ScreenArithmetic(snapshot As SilaOfflineSnapshot,
+    Private Shared Function ScreenArithmetic(snapshot As VelratoOfflineSnapshot,
                                              priceType As Integer,
                                              markup As Decimal,
                                              customerId As Long,
@@ -418,7 +418,7 @@ Public NotInheritable Class SilaOfflinePricing
                                              unit As SilaSnapUnit,
                                              currencyId As Integer,
                                              rate As Decimal,
-                                             free As Boolean) As SilaOfflinePrice
+                                             free As Boolean) As VelratoOfflinePrice
         Dim itemCurrency = snapshot.FindCurrency(item.CurrencyId)
         If itemCurrency Is Nothing OrElse rate <= 0D Then Return Unknown("rate", free)
 
@@ -477,7 +477,7 @@ Public NotInheritable Class SilaOfflinePricing
         baseValue = RoundAway(baseValue, 3)
         If baseValue = 0D Then free = True
 
-        Return New SilaOfflinePrice With {
+        Return New VelratoOfflinePrice With {
             .Status = SilaOfflinePriceStatus.Known,
             .Price = baseValue,
             .PriceType = priceType,
@@ -491,7 +491,7 @@ Public NotInheritable Class SilaOfflinePricing
     ''' Entry point. Kinds 2, 4, 6, 10, 13, 15 and 16 go to purchase and stock pricing; 1, 3, 5, 17
     ''' and 18 are sales. Any other kind is Unknown.
     ''' </summary>
-    Public Shared Function UnitPrice(snapshot As SilaOfflineSnapshot,
+    Public Shared Function UnitPrice(snapshot As VelratoOfflineSnapshot,
                                      kind As Integer,
                                      sheetId As Long,
                                      customerId As Long,
@@ -500,7 +500,7 @@ Public NotInheritable Class SilaOfflinePricing
                                      quantity As Decimal,
                                      localDate As Date,
                                      currencyId As Integer,
-                                     Optional typedRate As Decimal? = Nothing) As SilaOfflinePrice
+                                     Optional typedRate As Decimal? = Nothing) As VelratoOfflinePrice
         If snapshot Is Nothing Then Return Unknown("snapshot")
 
         Select Case kind

@@ -45,7 +45,7 @@ Public NotInheritable Class SilaOfflinePrinting
     End Sub
 
     ''' <summary>Converts a desktop snapshot to the agent's existing snapshot shape.</summary>
-    Public Shared Function ToAgentSnapshot(snapshot As SilaOfflineSnapshot) As JObject
+    Public Shared Function ToAgentSnapshot(snapshot As VelratoOfflineSnapshot) As JObject
         If snapshot Is Nothing Then Throw New ArgumentNullException(NameOf(snapshot))
         Dim agentSnapshot = New JObject()
         ' The version changes whenever the snapshot is rebuilt, because it comes from BuiltUtc
@@ -189,7 +189,7 @@ Public NotInheritable Class SilaOfflinePrinting
     ''' <summary>Render phase. Builds the selected paper's report and the kitchen
     ''' tickets with the agent's builders and stores them on the result as PDF for
     ''' queue preview. Nothing is sent to a printer.</summary>
-    Public Shared Function Render(entry As SilaOfflineEntry, snapshot As SilaOfflineSnapshot,
+    Public Shared Function Render(entry As SilaOfflineEntry, snapshot As VelratoOfflineSnapshot,
                                   parts As SilaOfflinePrintParts) As SilaOfflineRenderResult
         ' Control kinds and missing arguments return ARGS and render nothing.
         If entry Is Nothing OrElse snapshot Is Nothing OrElse SilaOfflineSeal.IsControlKind(entry.Kind) Then
@@ -226,7 +226,7 @@ Public NotInheritable Class SilaOfflinePrinting
 
     Private Shared Sub RenderPaper(kind As String, item As SilaCashierAgentHost.QueueItem,
                                    payload As JObject, agentSnapshot As JObject,
-                                   source As SilaOfflineSnapshot, logoFile As String,
+                                   source As VelratoOfflineSnapshot, logoFile As String,
                                    outcome As SilaOfflineRenderResult)
         Try
             Using report = BuildPaper(kind, item, payload, agentSnapshot, logoFile)
@@ -277,7 +277,7 @@ Public NotInheritable Class SilaOfflinePrinting
     ''' sale invoice, kitchen tickets follow when none were skipped; a reprint adds the
     ''' repeat message slips first and marks every ticket with the repeat message. Each
     ''' job records its own failure code; later jobs still run.</summary>
-    Public Shared Function Print(entry As SilaOfflineEntry, snapshot As SilaOfflineSnapshot,
+    Public Shared Function Print(entry As SilaOfflineEntry, snapshot As VelratoOfflineSnapshot,
                                  options As SilaOfflinePrintOptions) As SilaOfflinePrintResult
         If entry Is Nothing OrElse snapshot Is Nothing OrElse SilaOfflineSeal.IsControlKind(entry.Kind) Then
             ' Invalid arguments and control kinds report ARGS through NumberUsed and run no
@@ -544,7 +544,7 @@ Public NotInheritable Class SilaOfflinePrinting
     End Sub
 
     Private Shared Sub AlignWithProductPaper(kind As String, report As XtraReport,
-                                             agentSnapshot As JObject, snapshot As SilaOfflineSnapshot)
+                                             agentSnapshot As JObject, snapshot As VelratoOfflineSnapshot)
         ' Rounding happens before the format hooks are bound, so the bound values already
         ' carry the fixed scale.
         Dim data = TryCast(report.DataSource, System.Data.DataTable)
@@ -612,7 +612,7 @@ Public NotInheritable Class SilaOfflinePrinting
         Next
     End Sub
 
-    Private Shared Function FormatsOf(agentSnapshot As JObject) As SilaNumberFormat.Snapshot
+    Private Shared Function FormatsOf(agentSnapshot As JObject) As VelratoNumberFormat.Snapshot
         Dim digits = TryCast(agentSnapshot("numberDigits"), JArray)
         ' Exactly six entries are required; any other count turns formatting off.
         If digits Is Nothing OrElse digits.Count <> 6 Then Return Nothing
@@ -623,7 +623,7 @@ Public NotInheritable Class SilaOfflinePrinting
                 values(index) = CInt(SilaCashierAgentHost.LongOf(digits(index)))
             End If
         Next
-        Return New SilaNumberFormat.Snapshot(String.Empty, 1L, values, True, True, String.Empty, False)
+        Return New VelratoNumberFormat.Snapshot(String.Empty, 1L, values, True, True, String.Empty, False)
     End Function
 
     Private Shared Function PdfOf(report As XtraReport) As Byte()

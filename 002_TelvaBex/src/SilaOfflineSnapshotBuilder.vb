@@ -54,7 +54,7 @@ Public NotInheritable Class SilaOfflineSnapshotBuilder
     ''' </summary>
     Public Shared Function Build(ByVal connectionString As String, ByVal userNo As Long,
                                  ByVal branchId As Long, ByVal cancel As System.Threading.CancellationToken,
-                                 Optional ByVal stats As SilaOfflineSnapshotStats = Nothing) As SilaOfflineSnapshot
+                                 Optional ByVal stats As SilaOfflineSnapshotStats = Nothing) As VelratoOfflineSnapshot
         ' Fails before any database work when the connection string is blank or the user
         ' number is not an accepted actor.
         If String.IsNullOrWhiteSpace(connectionString) OrElse Not SilaOfflineActor.IsKnownActor(userNo) Then
@@ -66,7 +66,7 @@ Public NotInheritable Class SilaOfflineSnapshotBuilder
         Dim s = If(stats, New SilaOfflineSnapshotStats())
 
         cancel.ThrowIfCancellationRequested()
-        Dim snapshot As New SilaOfflineSnapshot()
+        Dim snapshot As New VelratoOfflineSnapshot()
         snapshot.UserNo = userNo
         snapshot.BranchId = branchId
 
@@ -335,7 +335,7 @@ Public NotInheritable Class SilaOfflineSnapshotBuilder
                     While rd.Read()
                         RowSeq += 1
                         If (RowSeq And 2047) = 0 Then cancel.ThrowIfCancellationRequested()
-                        snapshot.Stock(SilaOfflineSnapshot.StockKey(rd.GetInt32(0), rd.GetInt32(1))) = Norm(rd.GetDecimal(2))
+                        snapshot.Stock(VelratoOfflineSnapshot.StockKey(rd.GetInt32(0), rd.GetInt32(1))) = Norm(rd.GetDecimal(2))
                     End While
 
                     NextSet(rd)
@@ -556,7 +556,7 @@ Public NotInheritable Class SilaOfflineSnapshotBuilder
     ''' stops there.
     ''' </summary>
     Private Shared Sub ReadLastSales(ByVal r As SqlClient.SqlDataReader,
-                                     ByVal snapshot As SilaOfflineSnapshot,
+                                     ByVal snapshot As VelratoOfflineSnapshot,
                                      ByVal cancel As System.Threading.CancellationToken)
         ' Only accounts already in snapshot.Accounts are kept, so this must run after the
         ' accounts set has been read.
@@ -597,7 +597,7 @@ Public NotInheritable Class SilaOfflineSnapshotBuilder
             If Not CustKept Then
                 ' The key is built from account, item and currency. The query returns one row
                 ' per such triple (rn=1), so a key is never written twice.
-                CustBuf.Add(New KeyValuePair(Of String, SilaSnapLastSale)(SilaOfflineSnapshot.LastSaleKey(tId, r.GetInt32(1), r.GetInt32(2)),
+                CustBuf.Add(New KeyValuePair(Of String, SilaSnapLastSale)(VelratoOfflineSnapshot.LastSaleKey(tId, r.GetInt32(1), r.GetInt32(2)),
                                                                           New SilaSnapLastSale() With {
                                                                           .UnitPrice = If(r.IsDBNull(3), New Nullable(Of Decimal)(), New Nullable(Of Decimal)(Norm(r.GetDecimal(3)))),
                                                                           .DocumentDate = If(r.IsDBNull(4), Date.MinValue, r.GetDateTime(4))}))
@@ -619,7 +619,7 @@ Public NotInheritable Class SilaOfflineSnapshotBuilder
     ''' Returns every row read, including rows skipped after the cut.
     ''' </summary>
     Private Shared Function ReadLastPurchases(ByVal r As SqlClient.SqlDataReader,
-                                              ByVal snapshot As SilaOfflineSnapshot,
+                                              ByVal snapshot As VelratoOfflineSnapshot,
                                               ByVal cancel As System.Threading.CancellationToken) As Integer
         Dim CurItem As Integer = -1
         Dim Buf As New List(Of KeyValuePair(Of String, SilaSnapLastPurchase))()
@@ -648,7 +648,7 @@ Public NotInheritable Class SilaOfflineSnapshotBuilder
                 CurItem = iId
             End If
             If snapshot.LastPurchasesCapped Then Continue While
-            Buf.Add(New KeyValuePair(Of String, SilaSnapLastPurchase)(SilaOfflineSnapshot.LastPurchaseKey(iId, r.GetInt32(1)),
+            Buf.Add(New KeyValuePair(Of String, SilaSnapLastPurchase)(VelratoOfflineSnapshot.LastPurchaseKey(iId, r.GetInt32(1)),
                                                                        New SilaSnapLastPurchase() With {
                                                                        .UnitPrice = If(r.IsDBNull(2), New Nullable(Of Decimal)(), New Nullable(Of Decimal)(Norm(r.GetDecimal(2)))),
                                                                        .DocumentDate = If(r.IsDBNull(3), Date.MinValue, r.GetDateTime(3))}))
@@ -668,7 +668,7 @@ Public NotInheritable Class SilaOfflineSnapshotBuilder
     ''' later run would replace the earlier list in Serials.
     ''' </summary>
     Private Shared Function ReadSerials(ByVal r As SqlClient.SqlDataReader,
-                                        ByVal snapshot As SilaOfflineSnapshot,
+                                        ByVal snapshot As VelratoOfflineSnapshot,
                                         ByVal cancel As System.Threading.CancellationToken) As Integer
         Dim CurItem As Integer = -1
         Dim Buf As New List(Of String)()

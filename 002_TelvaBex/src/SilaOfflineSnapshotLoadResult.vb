@@ -3,6 +3,6 @@ Public NotInheritable Class SilaOfflineSnapshotLoadResult
     ''' <summary>
     ''' Stays Nothing unless set; read it according to Status.
     ''' </summary>
-    Public Snapshot As SilaOfflineSnapshot
+    Public Snapshot As VelratoOfflineSnapshot
     Public Detail As String = String.Empty
 End Class

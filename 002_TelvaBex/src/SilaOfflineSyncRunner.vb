@@ -88,7 +88,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
         Return result
     End Function
 
-    Private Shared Function ConnectionOf(options As SilaOfflineRunnerOptions, stepName As String) As String
+    Private Shared Function ConnectionOf(options As VelratoOfflineRunnerOptions, stepName As String) As String
         Dim connectionString As String = options.ConnectionString
         If options.ConnectionFor IsNot Nothing Then
             connectionString = options.ConnectionFor(stepName)
@@ -108,8 +108,8 @@ Public NotInheritable Class SilaOfflineSyncRunner
     ''' otherwise the steps run in order, and every pass ends with the status
     ''' file and the reference step.
     ''' </summary>
-    Public Shared Function RunCycle(store As SilaOfflineStore, options As SilaOfflineRunnerOptions, token As CancellationToken) As SilaOfflineRunnerStatus
-        Dim status As New SilaOfflineRunnerStatus()
+    Public Shared Function RunCycle(store As VelratoOfflineStore, options As VelratoOfflineRunnerOptions, token As CancellationToken) As VelratoOfflineRunnerStatus
+        Dim status As New VelratoOfflineRunnerStatus()
         If store Is Nothing OrElse Not store.IsProvisioned OrElse options Is Nothing OrElse String.IsNullOrWhiteSpace(options.ConnectionString) Then
             status.Result = "not_provisioned"
             Return status
@@ -150,7 +150,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
         Return status
     End Function
 
-    Private Shared Sub BeginStep(status As SilaOfflineRunnerStatus, options As SilaOfflineRunnerOptions, token As CancellationToken, stepName As String)
+    Private Shared Sub BeginStep(status As VelratoOfflineRunnerStatus, options As VelratoOfflineRunnerOptions, token As CancellationToken, stepName As String)
         ' Cancellation is checked at each step boundary. The step name is recorded before the
         ' step runs, so the last entry in Steps shows where a pass stopped.
         token.ThrowIfCancellationRequested()
@@ -160,7 +160,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
         End If
     End Sub
 
-    Private Shared Sub RunCore(store As SilaOfflineStore, options As SilaOfflineRunnerOptions, token As CancellationToken, status As SilaOfflineRunnerStatus)
+    Private Shared Sub RunCore(store As VelratoOfflineStore, options As VelratoOfflineRunnerOptions, token As CancellationToken, status As VelratoOfflineRunnerStatus)
         ' A malformed device key throws FormatException, which is not a transport type and
         ' ends as "error".
         Dim deviceKey As Guid = Guid.Parse(store.Device.DeviceKey)
@@ -274,7 +274,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
             If SilaOfflineActor.IsKnownActor(options.UserNo) AndAlso doRead AndAlso (Not options.PrepareUsers OrElse Not SilaOfflineUsers.IsExcluded(store, options.UserNo)) Then
                 BeginStep(status, options, token, "snapshot")
                 Try
-                    Dim snapshotBuild As SilaOfflineSnapshot =
+                    Dim snapshotBuild As VelratoOfflineSnapshot =
                         SilaOfflineSnapshotBuilder.Build(ConnectionOf(options, "snapshot"), options.UserNo, options.BranchId, token, Nothing)
                     snapshotBuild.Save(store)
                     status.SnapshotBuiltUtc = snapshotBuild.BuiltUtc
@@ -327,7 +327,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
         End Try
     End Sub
 
-    Private Shared Sub FillFromStore(store As SilaOfflineStore, status As SilaOfflineRunnerStatus)
+    Private Shared Sub FillFromStore(store As VelratoOfflineStore, status As VelratoOfflineRunnerStatus)
         Dim pending As Integer = 0
         For Each item As SilaOfflineStateInfo In store.ListStates()
             If item.State = "pending" Then
@@ -340,14 +340,14 @@ Public NotInheritable Class SilaOfflineSyncRunner
         End If
         ' Without a fresh snapshot the timestamp comes from the last status file.
         If status.SnapshotBuiltUtc = DateTime.MinValue Then
-            Dim previous As SilaOfflineRunnerStatus = ReadStatusFile(store)
+            Dim previous As VelratoOfflineRunnerStatus = ReadStatusFile(store)
             If previous IsNot Nothing Then
                 status.SnapshotBuiltUtc = previous.SnapshotBuiltUtc
             End If
         End If
     End Sub
 
-    Private Shared Sub WriteStatusFile(store As SilaOfflineStore, status As SilaOfflineRunnerStatus, userNo As Long)
+    Private Shared Sub WriteStatusFile(store As VelratoOfflineStore, status As VelratoOfflineRunnerStatus, userNo As Long)
         Dim obj As New JObject()
         ' Readers reject any version other than 1. snapshot_utc is an empty string when no
         ' snapshot time is known, and user is written but never read back.
@@ -365,7 +365,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
     Private Shared ReadOnly StrictUtf8 As New UTF8Encoding(False, True)
 
     ''' <summary>The last status file, or Nothing when there is none or it is unreadable.</summary>
-    Public Shared Function ReadStatusFile(store As SilaOfflineStore) As SilaOfflineRunnerStatus
+    Public Shared Function ReadStatusFile(store As VelratoOfflineStore) As VelratoOfflineRunnerStatus
         If store Is Nothing Then
             Return Nothing
         End If
@@ -379,7 +379,7 @@ Public NotInheritable Class SilaOfflineSyncRunner
             If obj.Value(Of Long)("v") <> 1 Then
                 Return Nothing
             End If
-            Return New SilaOfflineRunnerStatus With {
+            Return New VelratoOfflineRunnerStatus With {
                 .Result = obj.Value(Of String)("result"),
                 .LastRunUtc = SilaOfflineLogin.ParseUtc(obj.Value(Of String)("last_run_utc")),
                 .SnapshotBuiltUtc = SilaOfflineLogin.ParseUtc(obj.Value(Of String)("snapshot_utc"))
@@ -390,14 +390,14 @@ Public NotInheritable Class SilaOfflineSyncRunner
     End Function
 
     ''' <summary>Purely local status for the diagnostics and settings view.</summary>
-    Public Shared Function Describe(store As SilaOfflineStore) As SilaOfflineRunnerStatus
+    Public Shared Function Describe(store As VelratoOfflineStore) As VelratoOfflineRunnerStatus
         ' This makes no server call and reads only the status file and the store.
-        Dim status As New SilaOfflineRunnerStatus()
+        Dim status As New VelratoOfflineRunnerStatus()
         If store Is Nothing OrElse Not store.IsProvisioned Then
             status.Result = "not_provisioned"
             Return status
         End If
-        Dim previous As SilaOfflineRunnerStatus = ReadStatusFile(store)
+        Dim previous As VelratoOfflineRunnerStatus = ReadStatusFile(store)
         If previous IsNot Nothing Then
             status.Result = previous.Result
             status.LastRunUtc = previous.LastRunUtc

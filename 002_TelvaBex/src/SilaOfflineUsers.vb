@@ -45,7 +45,7 @@ Public NotInheritable Class SilaOfflineUsers
         "^u([0-9]{1,19})\.snap$", System.Text.RegularExpressions.RegexOptions.CultureInvariant)
 
     ' مصنّع اللقطة؛ قابل للاستبدال.
-    Friend Shared BuildSnapshot As System.Func(Of String, Long, Long, Threading.CancellationToken, SilaOfflineSnapshot) =
+    Friend Shared BuildSnapshot As System.Func(Of String, Long, Long, Threading.CancellationToken, VelratoOfflineSnapshot) =
         Function(cs, userNo, branchId, token) SilaOfflineSnapshotBuilder.Build(cs, userNo, branchId, token, Nothing)
 
     Private Sub New()
@@ -139,7 +139,7 @@ Public NotInheritable Class SilaOfflineUsers
     End Function
 
     ''' <summary>يقرأ prepare.vrf؛ أي تلف أو اختلاف نسخة يسقط إلى حالة خالية تعيد تجهيز كل شيء.</summary>
-    Friend Shared Function ReadState(store As SilaOfflineStore) As PrepareState
+    Friend Shared Function ReadState(store As VelratoOfflineStore) As PrepareState
         Dim state As New PrepareState
         If store Is Nothing Then Return state
         Try
@@ -187,7 +187,7 @@ Public NotInheritable Class SilaOfflineUsers
     End Function
 
     ''' <summary>يكتب prepare.vrf كاملاً.</summary>
-    Friend Shared Sub WriteState(store As SilaOfflineStore, state As PrepareState)
+    Friend Shared Sub WriteState(store As VelratoOfflineStore, state As PrepareState)
         Dim root As New JObject
         root("v") = New JValue(1L)
         root("round") = New JValue(state.Round)
@@ -222,14 +222,14 @@ Public NotInheritable Class SilaOfflineUsers
         Return item
     End Function
 
-    Private Shared Function SnapshotPath(store As SilaOfflineStore, userNo As Long) As String
+    Private Shared Function SnapshotPath(store As VelratoOfflineStore, userNo As Long) As String
         ' FileName uses forward slashes, and they are turned into Windows separators under the
         ' store folder.
-        Return System.IO.Path.Combine(store.Folder, SilaOfflineSnapshot.FileName(userNo).Replace("/"c, "\"c))
+        Return System.IO.Path.Combine(store.Folder, VelratoOfflineSnapshot.FileName(userNo).Replace("/"c, "\"c))
     End Function
 
     ''' <summary>يعدّد كل لقطات snapshot/u*.snap بالأرقام، من دون فحص قاعدة البيانات.</summary>
-    Friend Shared Function ListSnapshotUsers(store As SilaOfflineStore) As List(Of Long)
+    Friend Shared Function ListSnapshotUsers(store As VelratoOfflineStore) As List(Of Long)
         Dim users As New List(Of Long)
         Dim dir = System.IO.Path.Combine(store.Folder, "snapshot")
         If Not System.IO.Directory.Exists(dir) Then Return users
@@ -247,7 +247,7 @@ Public NotInheritable Class SilaOfflineUsers
     End Function
 
     ''' <summary>اللقطة الفعلية جاهزة بالشكل الحالي، أو فشلت في هذا الدور وتؤجل إلى الدور الجديد.</summary>
-    Private Shared Function SnapshotCurrent(store As SilaOfflineStore, st As UserState, round As Long, userNo As Long) As Boolean
+    Private Shared Function SnapshotCurrent(store As VelratoOfflineStore, st As UserState, round As Long, userNo As Long) As Boolean
         ' A failure in this round counts as current, so the same user is not retried until the
         ' next round. Version 12 must match the values set in Prepare and checked in Readiness.
         If st.SnapFailedRound = round Then Return True
@@ -261,7 +261,7 @@ Public NotInheritable Class SilaOfflineUsers
     End Function
 
     ''' <summary>ترتيب ثابت: المدخل أولاً، ثم فرع الجهاز، ثم الباقون بتسلسل رقم المستخدم.</summary>
-    Friend Shared Function OrderUsers(store As SilaOfflineStore, users As IEnumerable(Of CompanyUser), signedInUserNo As Long, pcBranchId As Long) As List(Of CompanyUser)
+    Friend Shared Function OrderUsers(store As VelratoOfflineStore, users As IEnumerable(Of CompanyUser), signedInUserNo As Long, pcBranchId As Long) As List(Of CompanyUser)
         ' OrderBy is stable. Rank 0 is the entrant or anyone signed in online here. Rank 1 is
         ' in-branch users, used only when a PC branch is given. Rank 2 is everyone else, and ties
         ' fall back to UserNo.
@@ -273,7 +273,7 @@ Public NotInheritable Class SilaOfflineUsers
 
     ''' <summary>إعداد دوري واحد ضمن ميزانية زمنية. كلمات المرور تُمحى في `finally`.</summary>
     Public Shared Function Prepare(connectionString As String,
-                            store As SilaOfflineStore,
+                            store As VelratoOfflineStore,
                             options As SilaOfflineUserPrepareOptions,
                             token As Threading.CancellationToken) As SilaOfflineUserPrepareResult
         Dim result As New SilaOfflineUserPrepareResult
@@ -436,7 +436,7 @@ Public NotInheritable Class SilaOfflineUsers
                             ' Counted once per snapshot, however many commands the builder runs.
                             Threading.Interlocked.Increment(SqlCommands)
                             Dim data = BuildSnapshot.Invoke(connectionString, user.UserNo, user.Branch, token).ToBytes()
-                            store.WriteProtected(SilaOfflineSnapshot.FileName(user.UserNo), data)
+                            store.WriteProtected(VelratoOfflineSnapshot.FileName(user.UserNo), data)
                             writer.Stop()
                             st.SnapUtc = Truncate(Date.UtcNow)
                             st.SnapRound = state.Round
@@ -485,7 +485,7 @@ Public NotInheritable Class SilaOfflineUsers
                     Try
                         Threading.Interlocked.Increment(SqlCommands)
                         Dim snapshot = BuildSnapshot.Invoke(connectionString, 0, options.PcBranchId, token)
-                        store.WriteProtected(SilaOfflineSnapshot.FileName(0), snapshot.ToBytes)
+                        store.WriteProtected(VelratoOfflineSnapshot.FileName(0), snapshot.ToBytes)
                         writer.Stop()
                         result.AdministratorSnapshot = True
                         result.Measures.Add(New SilaOfflineUserMeasure With {
@@ -519,14 +519,14 @@ Public NotInheritable Class SilaOfflineUsers
     End Function
 
     ''' <summary>مستخدم مستبعد في آخر حالة تجهيز محفوظة.</summary>
-    Public Shared Function IsExcluded(store As SilaOfflineStore, userNo As Long) As Boolean
+    Public Shared Function IsExcluded(store As VelratoOfflineStore, userNo As Long) As Boolean
         If store Is Nothing OrElse userNo <= 0 Then Return False
         ' Reads the whole state file on each call. A damaged or missing file gives False.
         Return ReadState(store).Excluded.Contains(userNo)
     End Function
 
     ''' <summary>هل توجد لقطة المستخدم الآن؟ محلي بحت - لا استعلام قاعدة بيانات.</summary>
-    Public Shared Function HasSnapshot(store As SilaOfflineStore, userNo As Long) As Boolean
+    Public Shared Function HasSnapshot(store As VelratoOfflineStore, userNo As Long) As Boolean
         ' Only numbers that IsKnownActor accepts can have a snapshot.
         If store Is Nothing OrElse Not SilaOfflineActor.IsKnownActor(userNo) Then Return False
         Try
@@ -541,7 +541,7 @@ Public NotInheritable Class SilaOfflineUsers
     End Function
 
     ''' <summary>وقت آخر كتابة لملف اللقطة بتوقيت UTC. Date.MinValue = لا لقطة أو تعذّرت قراءة وقتها.</summary>
-    Public Shared Function SnapshotWrittenUtc(store As SilaOfflineStore, userNo As Long) As Date
+    Public Shared Function SnapshotWrittenUtc(store As VelratoOfflineStore, userNo As Long) As Date
         If Not HasSnapshot(store, userNo) Then Return Date.MinValue
         Try
             Return System.IO.File.GetLastWriteTimeUtc(SnapshotPath(store, userNo))
@@ -557,7 +557,7 @@ Public NotInheritable Class SilaOfflineUsers
     ''' <summary>
     ''' موجز الاستعداد: عدد المسموحين، ومن له منهم تحقق محفوظ ولقطة بالشكل الحالي.
     ''' </summary>
-    Public Shared Function Readiness(store As SilaOfflineStore) As SilaOfflineReadiness
+    Public Shared Function Readiness(store As VelratoOfflineStore) As SilaOfflineReadiness
         Dim result As New SilaOfflineReadiness
         If store Is Nothing OrElse Not store.IsProvisioned Then Return result
         Dim state = ReadState(store)

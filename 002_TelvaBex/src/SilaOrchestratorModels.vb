@@ -501,16 +501,16 @@ Public Class SilaQueryPlan
     Private _RequiresSingleEntity As Boolean?
     Private _OutputPreference As String
     Private _Entities As SilaPlanEntities
-    Private _Filters As List(Of SilaPlanFilter)
-    Private _DateRange As SilaPlanDateRange
+    Private _Filters As List(Of VelratoPlanFilter)
+    Private _DateRange As VelratoPlanDateRange
     Private _GroupBy As List(Of String)
-    Private _Sort As List(Of SilaPlanSort)
+    Private _Sort As List(Of VelratoPlanSort)
     ''' <summary>
     ''' Nothing means no limit was given. 0 is a real value and is not the same.
     ''' </summary>
     Private _Limit As Integer?
     Private _NeedsResolution As List(Of String)
-    Private _Ambiguities As List(Of SilaPlanAmbiguity)
+    Private _Ambiguities As List(Of VelratoPlanAmbiguity)
     Private _FollowupMode As String
     ''' <summary>
     ''' Nothing means no confidence was reported, which is distinct from 0.
@@ -640,21 +640,21 @@ Public Class SilaQueryPlan
     End Property
 
     <JsonProperty("filters")>
-    Public Property Filters() As List(Of SilaPlanFilter)
+    Public Property Filters() As List(Of VelratoPlanFilter)
         Get
             Return _Filters
         End Get
-        Set(value As List(Of SilaPlanFilter))
+        Set(value As List(Of VelratoPlanFilter))
             _Filters = value
         End Set
     End Property
 
     <JsonProperty("date_range")>
-    Public Property DateRange() As SilaPlanDateRange
+    Public Property DateRange() As VelratoPlanDateRange
         Get
             Return _DateRange
         End Get
-        Set(value As SilaPlanDateRange)
+        Set(value As VelratoPlanDateRange)
             _DateRange = value
         End Set
     End Property
@@ -670,11 +670,11 @@ Public Class SilaQueryPlan
     End Property
 
     <JsonProperty("sort")>
-    Public Property Sort() As List(Of SilaPlanSort)
+    Public Property Sort() As List(Of VelratoPlanSort)
         Get
             Return _Sort
         End Get
-        Set(value As List(Of SilaPlanSort))
+        Set(value As List(Of VelratoPlanSort))
             _Sort = value
         End Set
     End Property
@@ -700,11 +700,11 @@ Public Class SilaQueryPlan
     End Property
 
     <JsonProperty("ambiguities")>
-    Public Property Ambiguities() As List(Of SilaPlanAmbiguity)
+    Public Property Ambiguities() As List(Of VelratoPlanAmbiguity)
         Get
             Return _Ambiguities
         End Get
-        Set(value As List(Of SilaPlanAmbiguity))
+        Set(value As List(Of VelratoPlanAmbiguity))
             _Ambiguities = value
         End Set
     End Property
@@ -750,13 +750,13 @@ Public Class SilaQueryPlan
         RequiresSingleEntity = Nothing
         OutputPreference = "auto"
         Entities = New SilaPlanEntities()
-        Filters = New List(Of SilaPlanFilter)()
-        DateRange = New SilaPlanDateRange()
+        Filters = New List(Of VelratoPlanFilter)()
+        DateRange = New VelratoPlanDateRange()
         GroupBy = New List(Of String)()
-        Sort = New List(Of SilaPlanSort)()
+        Sort = New List(Of VelratoPlanSort)()
         Limit = Nothing
         NeedsResolution = New List(Of String)()
-        Ambiguities = New List(Of SilaPlanAmbiguity)()
+        Ambiguities = New List(Of VelratoPlanAmbiguity)()
         FollowupMode = "none"
         Confidence = Nothing
     End Sub
@@ -779,82 +779,82 @@ End Class
 ''' account, store, cost_center, barcode.
 ''' </summary>
 Public Class SilaPlanEntities
-    Private _Customer As SilaEntityRef
-    Private _Item As SilaEntityRef
-    Private _Invoice As SilaEntityRef
-    Private _Account As SilaEntityRef
-    Private _Store As SilaEntityRef
-    Private _CostCenter As SilaEntityRef
-    Private _Barcode As SilaEntityRef
+    Private _Customer As VelratoEntityRef
+    Private _Item As VelratoEntityRef
+    Private _Invoice As VelratoEntityRef
+    Private _Account As VelratoEntityRef
+    Private _Store As VelratoEntityRef
+    Private _CostCenter As VelratoEntityRef
+    Private _Barcode As VelratoEntityRef
 
 #Region "Properties"
 
     <JsonProperty("customer")>
-    Public Property Customer() As SilaEntityRef
+    Public Property Customer() As VelratoEntityRef
         Get
             Return _Customer
         End Get
-        Set(value As SilaEntityRef)
+        Set(value As VelratoEntityRef)
             _Customer = value
         End Set
     End Property
 
     <JsonProperty("item")>
-    Public Property Item() As SilaEntityRef
+    Public Property Item() As VelratoEntityRef
         Get
             Return _Item
         End Get
-        Set(value As SilaEntityRef)
+        Set(value As VelratoEntityRef)
             _Item = value
         End Set
     End Property
 
     <JsonProperty("invoice")>
-    Public Property Invoice() As SilaEntityRef
+    Public Property Invoice() As VelratoEntityRef
         Get
             Return _Invoice
         End Get
-        Set(value As SilaEntityRef)
+        Set(value As VelratoEntityRef)
             _Invoice = value
         End Set
     End Property
 
     <JsonProperty("account")>
-    Public Property Account() As SilaEntityRef
+    Public Property Account() As VelratoEntityRef
         Get
             Return _Account
         End Get
-        Set(value As SilaEntityRef)
+        Set(value As VelratoEntityRef)
             _Account = value
         End Set
     End Property
 
     <JsonProperty("store")>
-    Public Property Store() As SilaEntityRef
+    Public Property Store() As VelratoEntityRef
         Get
             Return _Store
         End Get
-        Set(value As SilaEntityRef)
+        Set(value As VelratoEntityRef)
             _Store = value
         End Set
     End Property
 
     <JsonProperty("cost_center")>
-    Public Property CostCenter() As SilaEntityRef
+    Public Property CostCenter() As VelratoEntityRef
         Get
             Return _CostCenter
         End Get
-        Set(value As SilaEntityRef)
+        Set(value As VelratoEntityRef)
             _CostCenter = value
         End Set
     End Property
 
     <JsonProperty("barcode")>
-    Public Property Barcode() As SilaEntityRef
+    Public Property Barcode() As VelratoEntityRef
         Get
             Return _Barcode
         End Get
-        Set(value As SilaEntityRef)
+        Set(value As VelratoEntityRef)
             _Barcode = value
         End Set
     End Property
@@ -864,13 +864,13 @@ Public Class SilaPlanEntities
 #Region "Constructor"
 
     Public Sub New()
-        Customer = New SilaEntityRef("customer")
-        Item = New SilaEntityRef("item")
-        Invoice = New SilaEntityRef("invoice")
-        Account = New SilaEntityRef("account")
-        Store = New SilaEntityRef("store")
-        CostCenter = New SilaEntityRef("cost_center")
-        Barcode = New SilaEntityRef("barcode")
+        Customer = New VelratoEntityRef("customer")
+        Item = New VelratoEntityRef("item")
+        Invoice = New VelratoEntityRef("invoice")
+        Account = New VelratoEntityRef("account")
+        Store = New VelratoEntityRef("store")
+        CostCenter = New VelratoEntityRef("cost_center")
+        Barcode = New VelratoEntityRef("barcode")
     End Sub
 
     ''' <summary>
@@ -879,7 +879,7 @@ Public Class SilaPlanEntities
     ''' live instance held by this object, so changes made through it change the plan. A known type
     ''' can still return Nothing if that property was set to Nothing; call EnsureDefaults first.
     ''' </summary>
-    Public Function GetRef(entityType As String) As SilaEntityRef
+    Public Function GetRef(entityType As String) As VelratoEntityRef
         Select Case (If(entityType, "").Trim().ToLowerInvariant())
             Case "customer" : Return Customer
             Case "item" : Return Item
@@ -898,13 +898,13 @@ Public Class SilaPlanEntities
     ''' those used in New.
     ''' </summary>
     Public Sub EnsureDefaults()
-        If Customer Is Nothing Then Customer = New SilaEntityRef("customer")
-        If Item Is Nothing Then Item = New SilaEntityRef("item")
-        If Invoice Is Nothing Then Invoice = New SilaEntityRef("invoice")
-        If Account Is Nothing Then Account = New SilaEntityRef("account")
-        If Store Is Nothing Then Store = New SilaEntityRef("store")
-        If CostCenter Is Nothing Then CostCenter = New SilaEntityRef("cost_center")
-        If Barcode Is Nothing Then Barcode = New SilaEntityRef("barcode")
+        If Customer Is Nothing Then Customer = New VelratoEntityRef("customer")
+        If Item Is Nothing Then Item = New VelratoEntityRef("item")
+        If Invoice Is Nothing Then Invoice = New VelratoEntityRef("invoice")
+        If Account Is Nothing Then Account = New VelratoEntityRef("account")
+        If Store Is Nothing Then Store = New VelratoEntityRef("store")
+        If CostCenter Is Nothing Then CostCenter = New VelratoEntityRef("cost_center")
+        If Barcode Is Nothing Then Barcode = New VelratoEntityRef("barcode")
     End Sub
 
 #End Region

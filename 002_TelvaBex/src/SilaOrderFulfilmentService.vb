@@ -97,11 +97,11 @@ Public NotInheritable Class SilaOrderFulfilmentService
     Public Shared Function LineProgress(ByVal connection As SqlConnection,
                                         ByVal transaction As SqlTransaction,
                                         ByVal orderDocType As Long,
-                                        ByVal orderFatoraId As Long) As List(Of SilaOrderLineProgress)
+                                        ByVal orderFatoraId As Long) As List(Of VelratoOrderLineProgress)
 
         SilaOrderWorkflowSql.RequireOpen(connection, transaction)
 
-        Dim result As New List(Of SilaOrderLineProgress)()
+        Dim result As New List(Of VelratoOrderLineProgress)()
         ' When the schema is not ready, the result is an empty list rather than an error.
         ' Callers see the same thing as for an order with no qualifying lines.
         If Not SilaOrderWorkflowSettings.Read(connection, transaction).SchemaReady Then
@@ -127,7 +127,7 @@ Public NotInheritable Class SilaOrderFulfilmentService
             SilaOrderWorkflowSql.Query(connection, transaction, sql,
                 "@d", orderDocType, "@f", orderFatoraId)
         For Each row As DataRow In table.Rows
-            Dim item As New SilaOrderLineProgress With {
+            Dim item As New VelratoOrderLineProgress With {
                 .OrderDocType = orderDocType,
                 .OrderFatoraID = orderFatoraId,
                 .LineID = SilaOrderWorkflowSql.ToLong(row("LineID")),
@@ -173,11 +173,11 @@ Public NotInheritable Class SilaOrderFulfilmentService
     Public Shared Function Summary(ByVal connection As SqlConnection,
                                    ByVal transaction As SqlTransaction,
                                    ByVal orderDocType As Long,
-                                   ByVal orderFatoraId As Long) As SilaOrderProgressSummary
+                                   ByVal orderFatoraId As Long) As VelratoOrderProgressSummary
 
         Dim book As SilaOrderWorkflowBook =
             SilaOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType)
-        Dim result As New SilaOrderProgressSummary With {
+        Dim result As New VelratoOrderProgressSummary With {
             .OrderDocType = orderDocType,
             .OrderFatoraID = orderFatoraId,
             .BookType = book.BookType}
@@ -187,15 +187,15 @@ Public NotInheritable Class SilaOrderFulfilmentService
 
         ' Lines with Ordered 0 are left out of the totals and the states. Ordered comes from
         ' ABS and is never negative, so only zero lines are dropped.
-        Dim activeLines As List(Of SilaOrderLineProgress) =
-            result.Lines.Where(Function(item As SilaOrderLineProgress) item.Ordered > 0D).ToList()
-        result.Ordered = activeLines.Sum(Function(item As SilaOrderLineProgress) item.Ordered)
+        Dim activeLines As List(Of VelratoOrderLineProgress) =
+            result.Lines.Where(Function(item As VelratoOrderLineProgress) item.Ordered > 0D).ToList()
+        result.Ordered = activeLines.Sum(Function(item As VelratoOrderLineProgress) item.Ordered)
 
         ' Request books measure progress by the orders created from them. Billed is left unset
         ' and BillState is None.
         If SilaOrderWorkflowChain.IsPredecessorType(book.BookType) Then
             result.Fulfilled = activeLines.Sum(
-                Function(item As SilaOrderLineProgress)
+                Function(item As VelratoOrderLineProgress)
                     ' Each line is clamped to between 0 and Ordered before summing, so
                     ' over-delivery on one line cannot hide a shortfall on another. For
                     ' example, ordered 10 and 5 with 12 and 2 delivered gives 10 + 2 = 12, not
@@ -204,27 +204,27 @@ Public NotInheritable Class SilaOrderFulfilmentService
                                     Math.Max(0D, item.OrderedDownstream))
                 End Function)
             result.FulfilState = StateOf(activeLines,
-                Function(item As SilaOrderLineProgress)
+                Function(item As VelratoOrderLineProgress)
                     Return item.OrderedDownstream
                 End Function)
             result.BillState = SilaOrderProgressState.None
         Else
             result.Fulfilled = activeLines.Sum(
-                Function(item As SilaOrderLineProgress)
+                Function(item As VelratoOrderLineProgress)
                     Return Math.Min(item.Ordered,
                                     Math.Max(0D, item.FulfilledPosted))
                 End Function)
             result.Billed = activeLines.Sum(
-                Function(item As SilaOrderLineProgress)
+                Function(item As VelratoOrderLineProgress)
                     Return Math.Min(item.Ordered,
                                     Math.Max(0D, item.BilledPosted))
                 End Function)
             result.FulfilState = StateOf(activeLines,
-                Function(item As SilaOrderLineProgress)
+                Function(item As VelratoOrderLineProgress)
                     Return item.FulfilledPosted
                 End Function)
             result.BillState = StateOf(activeLines,
-                Function(item As SilaOrderLineProgress)
+                Function(item As VelratoOrderLineProgress)
                     Return item.BilledPosted
                 End Function)
         End If
@@ -236,16 +236,16 @@ Public NotInheritable Class SilaOrderFulfilmentService
     ''' only when every line's raw measure reaches its Ordered. Anything else is Partial. The
     ''' measure is not clamped, so a negative net total counts as not started.
     ''' </summary>
-    Friend Shared Function StateOf(ByVal lines As List(Of SilaOrderLineProgress),
-                                   ByVal measure As Func(Of SilaOrderLineProgress,
+    Friend Shared Function StateOf(ByVal lines As List(Of VelratoOrderLineProgress),
+                                   ByVal measure As Func(Of VelratoOrderLineProgress,
                                                             Decimal)) As SilaOrderProgressState
         If lines.Count = 0 OrElse
            Not lines.Any(
-               Function(item As SilaOrderLineProgress) measure(item) > 0D) Then
+               Function(item As VelratoOrderLineProgress) measure(item) > 0D) Then
             Return SilaOrderProgressState.None
         End If
         If lines.All(
-            Function(item As SilaOrderLineProgress)
+            Function(item As VelratoOrderLineProgress)
                 Return measure(item) >= item.Ordered
             End Function) Then
             Return SilaOrderProgressState.Complete
@@ -339,8 +339,8 @@ Public NotInheritable Class SilaOrderFulfilmentService
                                                    ByVal targetKind As SilaDocumentLinkKind,
                                                    Optional ByVal basis As SilaOrderBillBasis =
                                                        SilaOrderBillBasis.Auto) _
-                                                   As List(Of SilaOrderRemainingLine)
-        Dim result As New List(Of SilaOrderRemainingLine)()
+                                                   As List(Of VelratoOrderRemainingLine)
+        Dim result As New List(Of VelratoOrderRemainingLine)()
         ' Any refusal gives an empty list with no reason. Call CanCreateFrom directly to get
         ' the text.
         If Not CanCreateFrom(
@@ -352,7 +352,7 @@ Public NotInheritable Class SilaOrderFulfilmentService
         Dim policy As SilaOrderBillingPolicy =
             SilaOrderWorkflowSettings.BillingPolicy(
                 connection, transaction, orderDocType)
-        For Each line As SilaOrderLineProgress In LineProgress(
+        For Each line As VelratoOrderLineProgress In LineProgress(
             connection, transaction, orderDocType, orderFatoraId)
             Dim remaining As Decimal
             Select Case targetKind
@@ -369,7 +369,7 @@ Public NotInheritable Class SilaOrderFulfilmentService
             End Select
             ' Lines with zero or negative remaining quantity are left out.
             If remaining > 0D Then
-                result.Add(New SilaOrderRemainingLine With {
+                result.Add(New VelratoOrderRemainingLine With {
                     .Line = line,
                     .RemainingBase = remaining,
                     .RemainingInLineUnit = line.InLineUnit(remaining)})
@@ -385,8 +385,8 @@ Public NotInheritable Class SilaOrderFulfilmentService
                                                 ByVal transaction As SqlTransaction,
                                                 ByVal orderDocType As Long,
                                                 ByVal orderFatoraId As Long) _
-                                                As List(Of SilaOrderRemainingLine)
-        Dim result As New List(Of SilaOrderRemainingLine)()
+                                                As List(Of VelratoOrderRemainingLine)
+        Dim result As New List(Of VelratoOrderRemainingLine)()
         ' Eligibility is checked as for a Fulfil link, so the order must be a confirmed,
         ' non-pending order book. Lines are returned at their full Ordered quantity, whatever
         ' has already been delivered or billed.
@@ -394,10 +394,10 @@ Public NotInheritable Class SilaOrderFulfilmentService
                              SilaDocumentLinkKind.Fulfil) = String.Empty Then
             Return result
         End If
-        For Each line As SilaOrderLineProgress In LineProgress(
+        For Each line As VelratoOrderLineProgress In LineProgress(
             connection, transaction, orderDocType, orderFatoraId)
             If line.Ordered > 0D Then
-                result.Add(New SilaOrderRemainingLine With {
+                result.Add(New VelratoOrderRemainingLine With {
                     .Line = line,
                     .RemainingBase = line.Ordered,
                     .RemainingInLineUnit = line.InLineUnit(line.Ordered)})

@@ -6,7 +6,7 @@ Imports System.Data.SqlClient
 ''' label.
 ''' </summary>
 Public NotInheritable Class SilaOrderWorkflowDashboardProvider
-    Inherits SilaWorkspaceModuleDashboardProviderBase
+    Inherits VelratoWorkspaceModuleDashboardProviderBase
 
     Public Const PurchasesKey As String = "Orders.Purchases"
     Public Const SalesKey As String = "Orders.Sales"
@@ -163,7 +163,7 @@ Public NotInheritable Class SilaOrderWorkflowDashboardProvider
             "WHERE k.LinkKind=1 AND k.Del=0 AND k.TargetDocType=p.DocumentType AND k.TargetFatoraID=p.FatoraID)) AS FulfilQueueCount"
     End Function
 
-    Public Shared Function Parameters(ByVal context As SilaWorkspaceModuleDashboardContext, ByVal today As DateTime) As SqlParameter()
+    Public Shared Function Parameters(ByVal context As VelratoWorkspaceModuleDashboardContext, ByVal today As DateTime) As SqlParameter()
         Dim values As New List(Of SqlParameter)(QueryParameters(context))
         Dim m0 = New DateTime(today.Year, today.Month, 1)
         values.Add(New SqlParameter("@OwToday", SqlDbType.Date) With {.Value = today.Date})
@@ -182,8 +182,8 @@ Public NotInheritable Class SilaOrderWorkflowDashboardProvider
         Dim metricTable = TableAt(dataSet, 0)
         If metricTable.Rows.Count > 0 Then row = metricTable.Rows(0)
         If Inventory Then
-            AddMetric(snapshot, "بانتظار التسليم والاستلام", Number(row, "FulfilQueueCount"), SilaWorkspaceMetricKind.Count, "FulfilQueue", False,
-                SilaWorkspaceMetricAvailability.Available, "", "", "Current", "", "", "")
+            AddMetric(snapshot, "بانتظار التسليم والاستلام", Number(row, "FulfilQueueCount"), VelratoWorkspaceMetricKind.Count, "FulfilQueue", False,
+                VelratoWorkspaceMetricAvailability.Available, "", "", "Current", "", "", "")
             ' Must run after AddMetric: DetailCommand looks the metric up by key and silently does
             ' nothing if it is not there yet.
             DetailCommand(snapshot, "FulfilQueue", "BarOrderQueueFulfil")
@@ -194,16 +194,16 @@ Public NotInheritable Class SilaOrderWorkflowDashboardProvider
             Return
         End If
         Dim awaitFulfilLabel = If(Purchase, "بانتظار الاستلام", "بانتظار التسليم")
-        AddMetric(snapshot, "أوامر مفتوحة", Number(row, "OpenOrders"), SilaWorkspaceMetricKind.Count, "OpenOrders", False,
-            SilaWorkspaceMetricAvailability.Available, "", "", "Current", "", "", "")
-        AddMetric(snapshot, "أوامر متأخرة", Number(row, "LateOrders"), SilaWorkspaceMetricKind.Count, "LateOrders", False,
-            SilaWorkspaceMetricAvailability.Available, "", "", "Current", "", "", "")
-        AddMetric(snapshot, "بانتظار الاعتماد", Number(row, "AwaitingApproval"), SilaWorkspaceMetricKind.Count, "AwaitingApproval", False,
-            SilaWorkspaceMetricAvailability.Available, "", "", "Current", "", "", "")
-        AddMetric(snapshot, awaitFulfilLabel, Number(row, "AwaitingFulfil"), SilaWorkspaceMetricKind.Count, "AwaitingFulfil", False,
-            SilaWorkspaceMetricAvailability.Available, "", "", "Current", "", "", "")
-        AddMetric(snapshot, "بانتظار الفاتورة", Number(row, "AwaitingBill"), SilaWorkspaceMetricKind.Count, "AwaitingBill", False,
-            SilaWorkspaceMetricAvailability.Available, "", "", "Current", "", "", "")
+        AddMetric(snapshot, "أوامر مفتوحة", Number(row, "OpenOrders"), VelratoWorkspaceMetricKind.Count, "OpenOrders", False,
+            VelratoWorkspaceMetricAvailability.Available, "", "", "Current", "", "", "")
+        AddMetric(snapshot, "أوامر متأخرة", Number(row, "LateOrders"), VelratoWorkspaceMetricKind.Count, "LateOrders", False,
+            VelratoWorkspaceMetricAvailability.Available, "", "", "Current", "", "", "")
+        AddMetric(snapshot, "بانتظار الاعتماد", Number(row, "AwaitingApproval"), VelratoWorkspaceMetricKind.Count, "AwaitingApproval", False,
+            VelratoWorkspaceMetricAvailability.Available, "", "", "Current", "", "", "")
+        AddMetric(snapshot, awaitFulfilLabel, Number(row, "AwaitingFulfil"), VelratoWorkspaceMetricKind.Count, "AwaitingFulfil", False,
+            VelratoWorkspaceMetricAvailability.Available, "", "", "Current", "", "", "")
+        AddMetric(snapshot, "بانتظار الفاتورة", Number(row, "AwaitingBill"), VelratoWorkspaceMetricKind.Count, "AwaitingBill", False,
+            VelratoWorkspaceMetricAvailability.Available, "", "", "Current", "", "", "")
 
         ' -- قيادة: كل مؤشر ينقر إلى شاشته ------------------------
         DetailCommand(snapshot, "AwaitingBill", If(Purchase, "BarOrderQueueBillShra", "BarOrderQueueBillPay"))
@@ -213,14 +213,14 @@ Public NotInheritable Class SilaOrderWorkflowDashboardProvider
         DetailCommand(snapshot, "AwaitingFulfil", "BarOrderQueueFulfil")
 
         If Not Purchase Then
-            AddMetric(snapshot, "عروض أسعار مفتوحة", Number(row, "OpenQuotes"), SilaWorkspaceMetricKind.Count, "OpenQuotes", False,
-                SilaWorkspaceMetricAvailability.Available, "", "", "Current", "", "", "")
-            AddMetric(snapshot, "تحول العروض إلى أوامر", Number(row, "QuoteToOrder"), SilaWorkspaceMetricKind.Rate, "QuoteToOrder", False,
-                If(row IsNot Nothing AndAlso Not IsDBNull(row("QuoteToOrder")), SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.NoData),
+            AddMetric(snapshot, "عروض أسعار مفتوحة", Number(row, "OpenQuotes"), VelratoWorkspaceMetricKind.Count, "OpenQuotes", False,
+                VelratoWorkspaceMetricAvailability.Available, "", "", "Current", "", "", "")
+            AddMetric(snapshot, "تحول العروض إلى أوامر", Number(row, "QuoteToOrder"), VelratoWorkspaceMetricKind.Rate, "QuoteToOrder", False,
+                If(row IsNot Nothing AndAlso Not IsDBNull(row("QuoteToOrder")), VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.NoData),
                 "", "", "CurrentPeriod", "", "", "")
         End If
-        AddMetric(snapshot, "تحول الأوامر إلى فواتير", Number(row, "OrderToInvoice"), SilaWorkspaceMetricKind.Rate, "OrderToInvoice", False,
-            If(row IsNot Nothing AndAlso Not IsDBNull(row("OrderToInvoice")), SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.NoData),
+        AddMetric(snapshot, "تحول الأوامر إلى فواتير", Number(row, "OrderToInvoice"), VelratoWorkspaceMetricKind.Rate, "OrderToInvoice", False,
+            If(row IsNot Nothing AndAlso Not IsDBNull(row("OrderToInvoice")), VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.NoData),
             "", "", "CurrentPeriod", "", "", "")
 
         Dim thisMonth = Number(row, "ThisMonth")
@@ -228,11 +228,11 @@ Public NotInheritable Class SilaOrderWorkflowDashboardProvider
         ' بجوار رقم هذا الشهر نسبة الفرق عن الشهر السابق.
         Dim growth = If(lastMonth <> 0D, " (" & If(thisMonth >= lastMonth, "+", "") &
             Decimal.Round((thisMonth - lastMonth) * 100D / lastMonth, 1).ToString("0.0", System.Globalization.CultureInfo.InvariantCulture) & "%)", String.Empty)
-        AddMetric(snapshot, If(Purchase, "مشتريات هذا الشهر", "مبيعات هذا الشهر"), thisMonth, SilaWorkspaceMetricKind.Amount, "ThisMonth", True,
-            If(canViewAmounts, SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.PermissionDenied), "", "", "CurrentPeriod", "", "",
+        AddMetric(snapshot, If(Purchase, "مشتريات هذا الشهر", "مبيعات هذا الشهر"), thisMonth, VelratoWorkspaceMetricKind.Amount, "ThisMonth", True,
+            If(canViewAmounts, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.PermissionDenied), "", "", "CurrentPeriod", "", "",
             thisMonth.ToString("#,##0.000", System.Globalization.CultureInfo.InvariantCulture) & growth)
-        AddMetric(snapshot, "الشهر السابق", lastMonth, SilaWorkspaceMetricKind.Amount, "LastMonth", True,
-            If(canViewAmounts, SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.PermissionDenied), "", "", "CurrentPeriod", "", "", "")
+        AddMetric(snapshot, "الشهر السابق", lastMonth, VelratoWorkspaceMetricKind.Amount, "LastMonth", True,
+            If(canViewAmounts, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.PermissionDenied), "", "", "CurrentPeriod", "", "", "")
         ' Without amount rights the chart gets an empty table rather than a hidden one.
         snapshot.ChartRows = If(canViewAmounts, TableAt(dataSet, 1), New DataTable)
 
@@ -285,13 +285,13 @@ Public NotInheritable Class SilaOrderWorkflowDashboardProvider
     End Sub
 
     ' تُحمَّل كل الاستعلامات في DataSet واحد، وكلها قراءة فقط.
-    Public Overrides Async Function LoadAsync(ByVal context As SilaWorkspaceModuleDashboardContext,
+    Public Overrides Async Function LoadAsync(ByVal context As VelratoWorkspaceModuleDashboardContext,
                                                ByVal cancellationToken As System.Threading.CancellationToken) As System.Threading.Tasks.Task(Of SilaWorkspaceModuleDashboardSnapshot)
         Dim snapshot As New SilaWorkspaceModuleDashboardSnapshot With {
             .ChartTitle = If(Inventory, "الأذونات المعلّقة", If(Purchase, "صافي المشتريات المعتمدة آخر ستة أشهر", "صافي المبيعات المعتمدة آخر ستة أشهر")),
             .AlertsTitle = If(Inventory, "تنبيهات", If(Purchase, "أوامر شراء متأخرة عن موعد الاستلام", "أوامر بيع متأخرة عن موعد التسليم")),
             .DetailTitle = If(Inventory, "التفصيل", If(Purchase, "أعلى الموردين والأصناف في الفترة", "أعلى العملاء والأصناف في الفترة")),
-            .ChartKind = SilaWorkspaceModuleChartKind.Bar}
+            .ChartKind = VelratoWorkspaceModuleChartKind.Bar}
         ' The settings check runs before any query, so a disabled side or a disabled workflow
         ' never touches the database.
         If Not If(Inventory, SilaOrderWorkflowSettings.IsEnabled(Nothing), SilaOrderWorkflowSettings.IsSideEnabled(Purchase, Nothing)) Then

@@ -270,7 +270,7 @@ Public NotInheritable Class SilaPartyService
                             ' field.
                             If SilaModuleAccessService.ScopeAvailable("AccountCards") AndAlso
                                SilaPermissionEvaluator.Evaluate("accountcards.party.access",
-                                   New SilaPermissionContext With {.ResourceKey = "accountcards.party", .OwnerUserNo = owner}, False).ExecuteAllowed AndAlso
+                                   New VelratoPermissionContext With {.ResourceKey = "accountcards.party", .OwnerUserNo = owner}, False).ExecuteAllowed AndAlso
                                (SilaSubLedgerPickPolicy.CanPickType("BarCustomer") OrElse SilaSubLedgerPickPolicy.CanPickType("BarSupplier") OrElse
                                 SilaPartyLinkService.EligibleControls(cs, SilaSubLedgerPickRole.General, "", "").Count > 0) Then
                                 If record.PartyID <> 0 Then Return SilaPermissionEvaluator.CanExecuteLegacyField("ChEditHaraka", False)

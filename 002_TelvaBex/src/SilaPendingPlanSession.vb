@@ -46,5 +46,5 @@ Public Class SilaPendingPlanSession
     Public Property ExpiresAt As DateTime = DateTime.Now.AddMinutes(15)
 
     <JsonProperty("options")>
-    Public Property Options As List(Of SilaSuggestionOption) = New List(Of SilaSuggestionOption)
+    Public Property Options As List(Of VelratoSuggestionOption) = New List(Of VelratoSuggestionOption)
 End Class

@@ -24,8 +24,8 @@ Public NotInheritable Class SilaPermissionAuthorization
     ''' prior-policy evidence is resolved before any role grant is consulted.
     ''' </summary>
     Public Shared Function DecideRecord(evidence As SilaPermissionSubjectEvidence,
-                                        definition As SilaPermissionDefinition,
-                                        context As SilaPermissionContext) As SilaRoleResourceDecision
+                                        definition As VelratoPermissionDefinition,
+                                        context As VelratoPermissionContext) As SilaRoleResourceDecision
         ' Starts denied with reason RoleDeny. Each return below either replaces only the reason or
         ' grants explicitly.
         Dim result As New SilaRoleResourceDecision() With {
@@ -79,7 +79,7 @@ Public NotInheritable Class SilaPermissionAuthorization
 
         ' 4-5. Prior-permission policy: resolve inside the decision owner and apply
         '      before any ordinary role grant or context step.
-        Dim prior As SilaPriorPolicySnapshot = Nothing
+        Dim prior As VelratoPriorPolicySnapshot = Nothing
         Dim priorError As String = String.Empty
         prior = ResolvePriorPolicy(evidence, priorError)
         If priorError IsNot String.Empty Then
@@ -99,7 +99,7 @@ Public NotInheritable Class SilaPermissionAuthorization
     ''' unrestricted, and prior-policy evidence is resolved before any role grant.
     ''' </summary>
     Public Shared Function DecideAvailability(evidence As SilaPermissionSubjectEvidence,
-                                              definition As SilaPermissionDefinition) As SilaRoleResourceDecision
+                                              definition As VelratoPermissionDefinition) As SilaRoleResourceDecision
         Dim result As New SilaRoleResourceDecision() With {
             .PermissionKey = If(definition Is Nothing, String.Empty, definition.PermissionKey),
             .Reason = "RoleDeny"}
@@ -124,7 +124,7 @@ Public NotInheritable Class SilaPermissionAuthorization
         End If
 
         ' Resolve prior policy inside the decision owner from versioned evidence.
-        Dim prior As SilaPriorPolicySnapshot = Nothing
+        Dim prior As VelratoPriorPolicySnapshot = Nothing
         Dim priorError As String = String.Empty
         prior = ResolvePriorPolicy(evidence, priorError)
         If priorError IsNot String.Empty Then
@@ -174,7 +174,7 @@ Public NotInheritable Class SilaPermissionAuthorization
             normalizedAction = "access"
         End If
 
-        Dim definition As SilaPermissionDefinition = SilaPermissionCatalog.Find(normalizedResource & "." & normalizedAction)
+        Dim definition As VelratoPermissionDefinition = SilaPermissionCatalog.Find(normalizedResource & "." & normalizedAction)
         If definition Is Nothing Then
             result.Failed = True
             result.FailureReason = "UnknownAction"
@@ -195,7 +195,7 @@ Public NotInheritable Class SilaPermissionAuthorization
         End If
 
         ' Resolve prior policy inside the query owner from versioned evidence.
-        Dim prior As SilaPriorPolicySnapshot = Nothing
+        Dim prior As VelratoPriorPolicySnapshot = Nothing
         Dim priorError As String = String.Empty
         prior = ResolvePriorPolicy(evidence, priorError)
         If priorError IsNot String.Empty Then
@@ -226,7 +226,7 @@ Public NotInheritable Class SilaPermissionAuthorization
     ''' denied live availability, or denied live licence also fail the permission closed.
     ''' </summary>
     Private Shared Function EvidenceGate(evidence As SilaPermissionSubjectEvidence,
-                                         definition As SilaPermissionDefinition) As String
+                                         definition As VelratoPermissionDefinition) As String
         ' Checked before the evidence tests, so EditApproved is refused even when evidence is
         ' missing, and even for the administrator, whose short-circuit runs only after this gate
         ' returns empty.
@@ -253,7 +253,7 @@ Public NotInheritable Class SilaPermissionAuthorization
     End Function
 
     Private Shared Function ResolvePriorPolicy(evidence As SilaPermissionSubjectEvidence,
-                                                ByRef priorError As String) As SilaPriorPolicySnapshot
+                                                ByRef priorError As String) As VelratoPriorPolicySnapshot
         priorError = String.Empty
         ' Absent prior evidence is not an error. The caller gets Nothing with an empty error and
         ' continues, which keeps the legacy fallback and unrestricted exact allow overrides
@@ -348,7 +348,7 @@ Public NotInheritable Class SilaPermissionAuthorization
             currentGroups.Any(Function(groupNo) factByGroup(groupNo).HistoricalScreenAudit.Value)
         ' A null key set becomes an empty case-insensitive set. Under prior-policy evidence
         ' without eligible keys, no exact allow override can supply an action.
-        Return New SilaPriorPolicySnapshot(versioned.OldSchemaReadyAndMigrated.Value,
+        Return New VelratoPriorPolicySnapshot(versioned.OldSchemaReadyAndMigrated.Value,
                                            hadGrant,
                                            hadScreenAudit,
                                            If(versioned.EligibleExactAllowKeys, New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)),
@@ -357,8 +357,8 @@ Public NotInheritable Class SilaPermissionAuthorization
                                            versioned.BoundSubjectUserNo)
     End Function
 
-    Private Shared Function ValidateRecordContext(definition As SilaPermissionDefinition,
-                                                  context As SilaPermissionContext,
+    Private Shared Function ValidateRecordContext(definition As VelratoPermissionDefinition,
+                                                  context As VelratoPermissionContext,
                                                   bookBacked As Boolean) As String
         If context Is Nothing Then
             Return "ContextMissing"
@@ -386,17 +386,17 @@ Public NotInheritable Class SilaPermissionAuthorization
     ''' A user override denial is not negated by allowing rows or a legacy fallback.
     ''' </summary>
     Private Shared Function DecideOnRoles(evidence As SilaPermissionSubjectEvidence,
-                                          definition As SilaPermissionDefinition,
-                                          context As SilaPermissionContext,
+                                          definition As VelratoPermissionDefinition,
+                                          context As VelratoPermissionContext,
                                           recordContext As Boolean,
-                                          Optional prior As SilaPriorPolicySnapshot = Nothing) As SilaRoleResourceDecision
+                                          Optional prior As VelratoPriorPolicySnapshot = Nothing) As SilaRoleResourceDecision
         Dim result As New SilaRoleResourceDecision() With {
             .PermissionKey = definition.PermissionKey,
             .Reason = "RoleDeny"}
 
         ' 5. A user override denial on the permission or on its prerequisites
         '    (its .access or, for a print, its .view) blocks the allow.
-        Dim prerequisites As List(Of SilaPermissionDefinition) = PrerequisiteDefinitions(definition)
+        Dim prerequisites As List(Of VelratoPermissionDefinition) = PrerequisiteDefinitions(definition)
         ' A user deny on the permission or on any prerequisite wins over every role grant and
         ' every exact allow override.
         If AnyDenyWins(evidence, definition, prerequisites) Then
@@ -415,7 +415,7 @@ Public NotInheritable Class SilaPermissionAuthorization
             ' The tracked legacy runtime fallback is a detailed-decision reason for
             ' availability requests only; record requests and queries never consult
             ' it. Prior-policy evidence suppresses the legacy fallback.
-            Dim legacy As Func(Of SilaPermissionDefinition, Boolean) = Nothing
+            Dim legacy As Func(Of VelratoPermissionDefinition, Boolean) = Nothing
             ' The legacy fallback runs only when all three hold: no prior-policy snapshot, an
             ' availability request, and enforcement not ready. A legacy allow is limited to own
             ' scope.
@@ -489,9 +489,9 @@ Public NotInheritable Class SilaPermissionAuthorization
     ''' work-order non-null tree edit exception.
     ''' </summary>
     Private Shared Function RecordBranchCovers(evidence As SilaPermissionSubjectEvidence,
-                                         definition As SilaPermissionDefinition,
+                                         definition As VelratoPermissionDefinition,
                                          branch As SilaResourceScopeBranch,
-                                         context As SilaPermissionContext) As Boolean
+                                         context As VelratoPermissionContext) As Boolean
         ' Rows whose assigned books do not hold the context SheetID are excluded.
         If SilaPermissionCatalog.IsBookBackedResource(definition.ResourceKey) AndAlso
            Not branch.AssignedBooks.Contains(context.SheetID) Then
@@ -544,10 +544,10 @@ Public NotInheritable Class SilaPermissionAuthorization
     ''' entry (skipped for containers and Access itself) and, for a print, the
     ''' resource's <c>.view</c> entry.
     ''' </summary>
-    Private Shared Function PrerequisiteDefinitions(definition As SilaPermissionDefinition) _
-        As List(Of SilaPermissionDefinition)
+    Private Shared Function PrerequisiteDefinitions(definition As VelratoPermissionDefinition) _
+        As List(Of VelratoPermissionDefinition)
 
-        Dim result As New List(Of SilaPermissionDefinition)
+        Dim result As New List(Of VelratoPermissionDefinition)
 
         ' Skip container and Access catalog entries.
         If definition.IsContainer OrElse
@@ -557,7 +557,7 @@ Public NotInheritable Class SilaPermissionAuthorization
             Return result
         End If
 
-        Dim access As SilaPermissionDefinition = SilaPermissionCatalog.Find(definition.ResourceKey & ".access")
+        Dim access As VelratoPermissionDefinition = SilaPermissionCatalog.Find(definition.ResourceKey & ".access")
         ' Keeps a definition from listing itself when its own key is the .access key.
         If access IsNot Nothing AndAlso
            Not String.Equals(access.PermissionKey, definition.PermissionKey, StringComparison.OrdinalIgnoreCase) Then
@@ -567,7 +567,7 @@ Public NotInheritable Class SilaPermissionAuthorization
         ' Example: a Print on resource "orders" yields orders.access and orders.view when the
         ' catalog holds both.
         If String.Equals(definition.ActionName, "Print", StringComparison.OrdinalIgnoreCase) Then
-            Dim view As SilaPermissionDefinition = SilaPermissionCatalog.Find(definition.ResourceKey & ".view")
+            Dim view As VelratoPermissionDefinition = SilaPermissionCatalog.Find(definition.ResourceKey & ".view")
             If view IsNot Nothing Then
                 result.Add(view)
             End If
@@ -576,8 +576,8 @@ Public NotInheritable Class SilaPermissionAuthorization
     End Function
 
     Private Shared Function AnyDenyWins(evidence As SilaPermissionSubjectEvidence,
-                                        definition As SilaPermissionDefinition,
-                                        prerequisites As List(Of SilaPermissionDefinition)) As Boolean
+                                        definition As VelratoPermissionDefinition,
+                                        prerequisites As List(Of VelratoPermissionDefinition)) As Boolean
         Dim userOverride As System.Nullable(Of SilaPermissionEffect) =
             SilaPermissionEvaluator.ResolveUserOverride(evidence.UserOverrides, definition)
         ' Only a Deny counts here; an Allow override grants nothing on this path.
@@ -602,11 +602,11 @@ Public NotInheritable Class SilaPermissionAuthorization
     ''' scope is Own or the subject is limited to own records on the resource.
     ''' </summary>
     Private Shared Function QualifyingBranches(evidence As SilaPermissionSubjectEvidence,
-                                         definition As SilaPermissionDefinition,
+                                         definition As VelratoPermissionDefinition,
                                          resourceKey As String,
-                                         Optional prior As SilaPriorPolicySnapshot = Nothing) As List(Of SilaResourceScopeBranch)
+                                         Optional prior As VelratoPriorPolicySnapshot = Nothing) As List(Of SilaResourceScopeBranch)
         Dim result As New List(Of SilaResourceScopeBranch)
-        Dim prerequisites As List(Of SilaPermissionDefinition) = PrerequisiteDefinitions(definition)
+        Dim prerequisites As List(Of VelratoPermissionDefinition) = PrerequisiteDefinitions(definition)
 
         ' The user's own-only limit on this resource forces every branch of the resource to own
         ' rows, whatever scope the role itself has.
@@ -631,17 +631,17 @@ Public NotInheritable Class SilaPermissionAuthorization
             End If
 
             ' Resolve the action the role row grants under its action contract.
-            Dim resolvedRowAction As SilaPermissionDefinition =
+            Dim resolvedRowAction As VelratoPermissionDefinition =
                 SilaPermissionActionContract.ResolveForAuthorization(role, definition)
             ' Every prerequisite, plus the resource .view when the row requires it,
             ' must itself be supplied and not user-denied; an incomplete or denied
             ' edge grants nothing.
-            Dim branchPrerequisites As New List(Of SilaPermissionDefinition)(prerequisites)
+            Dim branchPrerequisites As New List(Of VelratoPermissionDefinition)(prerequisites)
             ' The .view is added at most once, since a print already carries it. When the catalog
             ' has no .view for the resource, the role contributes no branch.
             If SilaPermissionActionContract.RequiresViewForAuthorization(role, definition) AndAlso
                Not branchPrerequisites.Any(Function(item) String.Equals(item.ActionName, "View", StringComparison.OrdinalIgnoreCase)) Then
-                Dim viewDefinition As SilaPermissionDefinition = SilaPermissionCatalog.Find(resourceKey & ".view")
+                Dim viewDefinition As VelratoPermissionDefinition = SilaPermissionCatalog.Find(resourceKey & ".view")
                 If viewDefinition Is Nothing Then
                     Continue For
                 End If
@@ -703,11 +703,11 @@ Public NotInheritable Class SilaPermissionAuthorization
     ''' key is an eligible exact-allow key.
     ''' </summary>
     Private Shared Function ActionSupplied(role As SilaRoleResourceInput,
-                                           definition As SilaPermissionDefinition,
+                                           definition As VelratoPermissionDefinition,
                                            evidence As SilaPermissionSubjectEvidence,
                                            enforcement As Boolean,
-                                           Optional prior As SilaPriorPolicySnapshot = Nothing) As Boolean
-        Dim supplied As SilaPermissionDefinition =
+                                           Optional prior As VelratoPriorPolicySnapshot = Nothing) As Boolean
+        Dim supplied As VelratoPermissionDefinition =
             SilaPermissionActionContract.ResolveForAuthorization(role, definition)
         ' A role whose contract resolves no definition for the action supplies nothing.
         If supplied Is Nothing Then

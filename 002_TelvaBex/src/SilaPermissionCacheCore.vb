@@ -225,7 +225,7 @@ Friend NotInheritable Class SilaPermissionFullGrantCommandStamp
     Friend Sub New(ByVal expectedValue As SilaPermissionRoleEditStamp,
                    ByVal versionsValue As IDictionary(Of String, Integer),
                    ByVal actorValue As Long,
-                   ByVal sessionValue As SilaSessionContext,
+                   ByVal sessionValue As VelratoSessionContext,
                    ByVal requestedValue As IEnumerable(Of String),
                    ByVal catalogueWideValue As Boolean)
         Expected = expectedValue
@@ -252,7 +252,7 @@ Friend NotInheritable Class SilaPermissionFullGrantCommandStamp
     Friend ReadOnly Property Expected As SilaPermissionRoleEditStamp
     Friend ReadOnly Property ExpectedVersions As IReadOnlyDictionary(Of String, Integer)
     Friend ReadOnly Property ActorUserNo As Long
-    Friend ReadOnly Property Session As SilaSessionContext
+    Friend ReadOnly Property Session As VelratoSessionContext
     Friend ReadOnly Property SessionKey As String
     Friend ReadOnly Property CommandID As Guid
     Friend ReadOnly Property CatalogueWide As Boolean
@@ -264,7 +264,7 @@ Friend NotInheritable Class SilaPermissionCurrentIntentWriteContext
     Friend Sub New(ByVal expectedValue As SilaPermissionRoleEditStamp,
                    ByVal versionsValue As IDictionary(Of String, Integer),
                    ByVal actorValue As Long,
-                   ByVal sessionValue As SilaSessionContext,
+                   ByVal sessionValue As VelratoSessionContext,
                    ByVal generationValue As String,
                    ByVal commandValue As SilaPermissionFullGrantCommandStamp)
         Expected = expectedValue
@@ -283,7 +283,7 @@ Friend NotInheritable Class SilaPermissionCurrentIntentWriteContext
     Friend ReadOnly Property Expected As SilaPermissionRoleEditStamp
     Friend ReadOnly Property ExpectedVersions As IReadOnlyDictionary(Of String, Integer)
     Friend ReadOnly Property ActorUserNo As Long
-    Friend ReadOnly Property Session As SilaSessionContext
+    Friend ReadOnly Property Session As VelratoSessionContext
     Friend ReadOnly Property SessionKey As String
     Friend Property ArmedNativeGeneration As String
     Friend ReadOnly Property FullCommand As SilaPermissionFullGrantCommandStamp

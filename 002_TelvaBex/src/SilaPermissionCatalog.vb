@@ -74,14 +74,14 @@ Public NotInheritable Class SilaPermissionCatalog
     ''' moves above what it depends on, that field is Nothing during type initialisation. The
     ''' resulting TypeInitializationException makes the whole class unusable.
     ''' </summary>
-    Private Shared ReadOnly Presentations As List(Of SilaPermissionModulePresentation) = BuildModulePresentations()
-    Private Shared ReadOnly Definitions As List(Of SilaPermissionDefinition) = BuildDefinitions()
+    Private Shared ReadOnly Presentations As List(Of VelratoPermissionModulePresentation) = BuildModulePresentations()
+    Private Shared ReadOnly Definitions As List(Of VelratoPermissionDefinition) = BuildDefinitions()
     ''' <summary>
     ''' ToDictionary throws on a duplicate key, and keys are compared ignoring case. Two definitions
     ''' with the same PermissionKey therefore stop the type from initialising. Blank keys are left
     ''' out, so Find can never return them.
     ''' </summary>
-    Private Shared ReadOnly ByKey As Dictionary(Of String, SilaPermissionDefinition) = Definitions _
+    Private Shared ReadOnly ByKey As Dictionary(Of String, VelratoPermissionDefinition) = Definitions _
         .Where(Function(item) Not String.IsNullOrWhiteSpace(item.PermissionKey)) _
         .ToDictionary(Function(item) item.PermissionKey, StringComparer.OrdinalIgnoreCase)
     ''' <summary>
@@ -102,7 +102,7 @@ Public NotInheritable Class SilaPermissionCatalog
     Private Sub New()
     End Sub
 
-    Public Shared ReadOnly Property All As IReadOnlyList(Of SilaPermissionDefinition)
+    Public Shared ReadOnly Property All As IReadOnlyList(Of VelratoPermissionDefinition)
         Get
             ' The wrapper blocks adding and removing entries, but the definitions are the shared
             ' instances built here. Setting a property on one changes it for every caller.
@@ -110,28 +110,28 @@ Public NotInheritable Class SilaPermissionCatalog
         End Get
     End Property
 
-    Public Shared ReadOnly Property ModulePresentations As IReadOnlyList(Of SilaPermissionModulePresentation)
+    Public Shared ReadOnly Property ModulePresentations As IReadOnlyList(Of VelratoPermissionModulePresentation)
         Get
             Return Presentations.AsReadOnly()
         End Get
     End Property
 
-    Public Shared Function Find(permissionKey As String) As SilaPermissionDefinition
+    Public Shared Function Find(permissionKey As String) As VelratoPermissionDefinition
         If String.IsNullOrWhiteSpace(permissionKey) Then Return Nothing
-        Dim result As SilaPermissionDefinition = Nothing
+        Dim result As VelratoPermissionDefinition = Nothing
         ' The lookup trims the key and ignores case. It returns Nothing for a blank or unknown
         ' key.
         ByKey.TryGetValue(permissionKey.Trim(), result)
         Return result
     End Function
 
-    Private Shared Function BuildModulePresentations() As List(Of SilaPermissionModulePresentation)
+    Private Shared Function BuildModulePresentations() As List(Of VelratoPermissionModulePresentation)
         ' There is one presentation per entry of SilaAppCatalog.All, in the same order.
         Return SilaAppCatalog.All.Select(Function(app) ModulePresentation(app.Key, app.Caption, app.Category, app.DisplayOrder, app.IconField)).ToList()
     End Function
 
-    Private Shared Function ModulePresentation(key As String, caption As String, category As String, displayOrder As Integer, iconField As String) As SilaPermissionModulePresentation
-        Return New SilaPermissionModulePresentation With {
+    Private Shared Function ModulePresentation(key As String, caption As String, category As String, displayOrder As Integer, iconField As String) As VelratoPermissionModulePresentation
+        Return New VelratoPermissionModulePresentation With {
             .Key = key,
             .Caption = caption,
             .Category = category,
@@ -144,7 +144,7 @@ Public NotInheritable Class SilaPermissionCatalog
     ''' This runs once, after every definition has been added. Definitions whose module key is empty
     ''' or has no matching presentation keep their module fields unchanged.
     ''' </summary>
-    Private Shared Sub ApplyPresentationMetadata(definitionItems As IEnumerable(Of SilaPermissionDefinition))
+    Private Shared Sub ApplyPresentationMetadata(definitionItems As IEnumerable(Of VelratoPermissionDefinition))
         For Each item In definitionItems
             Dim moduleKey = ResolveModuleKey(item)
             ' This is a linear search; the first presentation whose key matches, ignoring case,
@@ -189,7 +189,7 @@ Public NotInheritable Class SilaPermissionCatalog
         Next
     End Sub
 
-    Private Shared Function ResolveModuleKey(definition As SilaPermissionDefinition) As String
+    Private Shared Function ResolveModuleKey(definition As VelratoPermissionDefinition) As String
         If definition Is Nothing Then Return String.Empty
         ' Customer and supplier cards sit in the sales and purchases domains but are listed under
         ' accountcards. This check must come before the domain switch, which would return sales or
@@ -236,7 +236,7 @@ Public NotInheritable Class SilaPermissionCatalog
         End Select
     End Function
 
-    Public Shared Function CapacityBasisKey(definition As SilaPermissionDefinition) As String
+    Public Shared Function CapacityBasisKey(definition As VelratoPermissionDefinition) As String
         If definition Is Nothing Then Return String.Empty
         ' A seeded action counts against the key it was seeded from. For example,
         ' sales.invoice.editdraft gives sales.invoice.edit, while sales.invoice.edit gives itself.
@@ -244,7 +244,7 @@ Public NotInheritable Class SilaPermissionCatalog
     End Function
 
     ' تعديل المسودة/المعتمد المشتق من عمود التعديل (متلازمة الحالة).
-    Public Shared Function IsSeededEditAction(definition As SilaPermissionDefinition) As Boolean
+    Public Shared Function IsSeededEditAction(definition As VelratoPermissionDefinition) As Boolean
         ' This is true only for EditDraft and EditApproved entries that have a seed key and
         ' contract version 0. Seeded unlock actions are excluded, and so is
         ' accounting.financialtxn.editdraft, which has no seed key.
@@ -263,7 +263,7 @@ Public NotInheritable Class SilaPermissionCatalog
             .Select(Function(item) item.PermissionKey.ToLowerInvariant()), StringComparer.OrdinalIgnoreCase)
     End Function
 
-    Public Shared Function IsLateColumnDefinition(definition As SilaPermissionDefinition) As Boolean
+    Public Shared Function IsLateColumnDefinition(definition As VelratoPermissionDefinition) As Boolean
         ' For example, settings.websync.access (1024, one column, no seed) is late;
         ' settings.silaai.access (1023) is not. The CRM container also qualifies: it has one
         ' column at 1045.
@@ -279,8 +279,8 @@ Public NotInheritable Class SilaPermissionCatalog
             AndAlso item.LegacyFields.Length = 1).Select(Function(item) item.PermissionKey.ToLowerInvariant()), StringComparer.OrdinalIgnoreCase)
     End Function
 
-    Public Shared Function FindByLegacyField(fieldName As String) As List(Of SilaPermissionDefinition)
-        If String.IsNullOrWhiteSpace(fieldName) Then Return New List(Of SilaPermissionDefinition)
+    Public Shared Function FindByLegacyField(fieldName As String) As List(Of VelratoPermissionDefinition)
+        If String.IsNullOrWhiteSpace(fieldName) Then Return New List(Of VelratoPermissionDefinition)
         ' One column can back many definitions. ChDeleteHaraka backs every delete from AddResource
         ' and most cancel actions. BarFatoraPay backs the access, create, view and print actions
         ' of sales.invoice. Edit-family entries match on either of their two columns. The result
@@ -288,8 +288,8 @@ Public NotInheritable Class SilaPermissionCatalog
         Return Definitions.Where(Function(item) item.LegacyFields.Any(Function(candidate) String.Equals(candidate, fieldName.Trim(), StringComparison.OrdinalIgnoreCase))).ToList()
     End Function
 
-    Public Shared Function ResourceDefinitions(resourceKey As String) As List(Of SilaPermissionDefinition)
-        If String.IsNullOrWhiteSpace(resourceKey) Then Return New List(Of SilaPermissionDefinition)
+    Public Shared Function ResourceDefinitions(resourceKey As String) As List(Of VelratoPermissionDefinition)
+        If String.IsNullOrWhiteSpace(resourceKey) Then Return New List(Of VelratoPermissionDefinition)
         ' Results are ordered by SortOrder, which follows the order of the Add calls. Unlike Find,
         ' the key is not trimmed.
         Return Definitions.Where(Function(item) String.Equals(item.ResourceKey, resourceKey, StringComparison.OrdinalIgnoreCase)).OrderBy(Function(item) item.SortOrder).ToList()
@@ -385,7 +385,7 @@ Public NotInheritable Class SilaPermissionCatalog
     ''' EditApproved, but denying EditDraft does not cover Edit. Denying Lock covers Unlock, not the
     ''' reverse.
     ''' </summary>
-    Public Shared Function DenyFamilyCovers(deniedDefinition As SilaPermissionDefinition, targetDefinition As SilaPermissionDefinition) As Boolean
+    Public Shared Function DenyFamilyCovers(deniedDefinition As VelratoPermissionDefinition, targetDefinition As VelratoPermissionDefinition) As Boolean
         If deniedDefinition Is Nothing OrElse targetDefinition Is Nothing Then Return False
         If String.Equals(deniedDefinition.PermissionKey, targetDefinition.PermissionKey, StringComparison.OrdinalIgnoreCase) Then Return True
         If Not String.Equals(deniedDefinition.ResourceKey, targetDefinition.ResourceKey, StringComparison.OrdinalIgnoreCase) Then Return False
@@ -406,7 +406,7 @@ Public NotInheritable Class SilaPermissionCatalog
     ''' whose deny would cover this definition. It returns an empty list for every other action,
     ''' never Nothing.
     ''' </summary>
-    Public Shared Function DenyFamilyPredecessorKeys(definition As SilaPermissionDefinition) As List(Of String)
+    Public Shared Function DenyFamilyPredecessorKeys(definition As VelratoPermissionDefinition) As List(Of String)
         Dim keys As New List(Of String)()
         If definition Is Nothing Then Return keys
         If String.Equals(definition.ActionName, "EditDraft", StringComparison.OrdinalIgnoreCase) OrElse
@@ -422,8 +422,8 @@ Public NotInheritable Class SilaPermissionCatalog
         Return keys
     End Function
 
-    Private Shared Function BuildDefinitions() As List(Of SilaPermissionDefinition)
-        Dim result As New List(Of SilaPermissionDefinition)()
+    Private Shared Function BuildDefinitions() As List(Of VelratoPermissionDefinition)
+        Dim result As New List(Of VelratoPermissionDefinition)()
         ' This counter is passed ByRef through every helper, so SortOrder is one running number
         ' over the whole catalog in call order. Inserting a call shifts the SortOrder of every
         ' later definition.
@@ -658,7 +658,7 @@ Public NotInheritable Class SilaPermissionCatalog
     End Function
 
 
-    Friend Shared Function IsKeyOnlyRoleDefinition(definition As SilaPermissionDefinition) As Boolean
+    Friend Shared Function IsKeyOnlyRoleDefinition(definition As VelratoPermissionDefinition) As Boolean
         ' Key-only means containers plus Access bridges at LegacyBridgeBackfillVersion. That
         ' covers the bulk bridge table but none of the later single bridges, which carry other
         ' versions.
@@ -670,16 +670,16 @@ Public NotInheritable Class SilaPermissionCatalog
     ''' hospital.admission.create, edit, delete and print come from AddHospitalDocumentActions at
     ''' 1028. Each call rescans the catalog through ResourceDefinitions.
     ''' </summary>
-    Friend Shared Function IsMixedResourceKeyOnlyDefinition(definition As SilaPermissionDefinition) As Boolean
+    Friend Shared Function IsMixedResourceKeyOnlyDefinition(definition As VelratoPermissionDefinition) As Boolean
         If IsKeyOnlyRoleDefinition(definition) AndAlso Not String.IsNullOrWhiteSpace(definition.ResourceKey) Then Return ResourceDefinitions(definition.ResourceKey).Any(Function(item) Not IsKeyOnlyRoleDefinition(item))
         Return False
     End Function
-    Private Shared Sub AddDomain(result As List(Of SilaPermissionDefinition), ByRef order As Integer, domainKey As String, caption As String, scopeTag As String, ParamArray legacyFields() As String)
+    Private Shared Sub AddDomain(result As List(Of VelratoPermissionDefinition), ByRef order As Integer, domainKey As String, caption As String, scopeTag As String, ParamArray legacyFields() As String)
         order += 1
         ' The container key is module.<domain>.access, with its resource key equal to the domain
         ' key, action Module and no ParentKey. A ParamArray called with no extra names gives an
         ' empty array, which leaves LicensePermissionName empty.
-        result.Add(New SilaPermissionDefinition() With {
+        result.Add(New VelratoPermissionDefinition() With {
             .PermissionKey = "module." & domainKey & ".access",
             .DomainKey = domainKey,
             .ResourceKey = domainKey,
@@ -693,7 +693,7 @@ Public NotInheritable Class SilaPermissionCatalog
         })
     End Sub
 
-    Private Shared Sub AddAccess(result As List(Of SilaPermissionDefinition), ByRef order As Integer, domainKey As String, resourceKey As String, caption As String, scopeTag As String, legacyField As String)
+    Private Shared Sub AddAccess(result As List(Of VelratoPermissionDefinition), ByRef order As Integer, domainKey As String, resourceKey As String, caption As String, scopeTag As String, legacyField As String)
         ' The license name and the legacy field are both this one column.
         AddSimpleAction(result, order, domainKey, resourceKey, resourceKey & ".access", caption, "Access", scopeTag, legacyField, legacyField)
     End Sub
@@ -704,7 +704,7 @@ Public NotInheritable Class SilaPermissionCatalog
     ''' accessLegacy as its license name. The version and visibility arguments affect only approve
     ''' and cancel.
     ''' </summary>
-    Private Shared Sub AddResource(result As List(Of SilaPermissionDefinition), ByRef order As Integer, domainKey As String, resourceKey As String, caption As String, scopeTag As String,
+    Private Shared Sub AddResource(result As List(Of VelratoPermissionDefinition), ByRef order As Integer, domainKey As String, resourceKey As String, caption As String, scopeTag As String,
                                    accessLegacy As String, saveLegacy As String, supportsEdit As Boolean, supportsDelete As Boolean, supportsPrint As Boolean, supportsApprove As Boolean,
                                    Optional cancelLegacyField As String = "ChDeleteHaraka", Optional approveLegacy As String = Nothing,
                                    Optional supportsLock As Boolean = False,
@@ -766,17 +766,17 @@ Public NotInheritable Class SilaPermissionCatalog
         End If
     End Sub
 
-    Private Shared Sub AddSimpleAction(result As List(Of SilaPermissionDefinition), ByRef order As Integer, domainKey As String, resourceKey As String, permissionKey As String, caption As String, actionName As String, scopeTag As String, licensePermissionName As String, legacyField As String)
+    Private Shared Sub AddSimpleAction(result As List(Of VelratoPermissionDefinition), ByRef order As Integer, domainKey As String, resourceKey As String, permissionKey As String, caption As String, actionName As String, scopeTag As String, licensePermissionName As String, legacyField As String)
         ' This is the single-column form, so LegacyAllRequired is False.
         AddSimpleAction(result, order, domainKey, resourceKey, permissionKey, caption, actionName, scopeTag, licensePermissionName, New String() {legacyField}, False)
     End Sub
 
-    Private Shared Sub AddSimpleAction(result As List(Of SilaPermissionDefinition), ByRef order As Integer, domainKey As String, resourceKey As String, permissionKey As String, caption As String, actionName As String, scopeTag As String, licensePermissionName As String, legacyFields() As String, legacyAllRequired As Boolean)
+    Private Shared Sub AddSimpleAction(result As List(Of VelratoPermissionDefinition), ByRef order As Integer, domainKey As String, resourceKey As String, permissionKey As String, caption As String, actionName As String, scopeTag As String, licensePermissionName As String, legacyFields() As String, legacyAllRequired As Boolean)
         order += 1
         ' ParentKey is composed from the domain key and not looked up, so it names an existing
         ' container only where AddDomain ran for that domain. LegacyFields always receives an
         ' array, never Nothing.
-        result.Add(New SilaPermissionDefinition() With {
+        result.Add(New VelratoPermissionDefinition() With {
             .PermissionKey = permissionKey,
             .ParentKey = "module." & domainKey & ".access",
             .DomainKey = domainKey,
@@ -791,7 +791,7 @@ Public NotInheritable Class SilaPermissionCatalog
         })
     End Sub
 
-    Private Shared Sub AddLegacyBridges(result As List(Of SilaPermissionDefinition), ByRef order As Integer)
+    Private Shared Sub AddLegacyBridges(result As List(Of VelratoPermissionDefinition), ByRef order As Integer)
         For Each item In New String()() {
         New String() {"sales", "sales.section.invoicespage", "صفحة الفواتير", "RibbonPageFatora"},
         New String() {"sales", "sales.supplyorder", "أمر بيع", "BarFatoraGarmetraPayNo"},
@@ -1026,7 +1026,7 @@ Public NotInheritable Class SilaPermissionCatalog
         AddOrderWorkflowActions(result, order)
     End Sub
 
-    Private Shared Sub AddHospitalDocumentActions(result As List(Of SilaPermissionDefinition), ByRef order As Integer)
+    Private Shared Sub AddHospitalDocumentActions(result As List(Of VelratoPermissionDefinition), ByRef order As Integer)
         Const permissionScope = "Hospital"
         Const backfillVersion = HospitalDocumentActionsBackfillVersion
         ' The scope here is a fixed Hospital tag rather than PermissionScope of a column.
@@ -1052,7 +1052,7 @@ Public NotInheritable Class SilaPermissionCatalog
         AddSimpleAction(result, order, "hospital", "hospital.lab", "hospital.lab.external-post", "ترحيل قيد Lab to Lab", "Edit", permissionScope, "BarHospitalLabResult", "BarHospitalLabResult") : result(result.Count - 1).BackfillVersion = LabExternalBackfillVersion
     End Sub
 
-    Private Shared Sub AddOrderWorkflowActions(result As List(Of SilaPermissionDefinition), ByRef order As Integer)
+    Private Shared Sub AddOrderWorkflowActions(result As List(Of VelratoPermissionDefinition), ByRef order As Integer)
         ' This adds ten definitions, five workflow actions for each of sales.order and
         ' purchases.order. For example, sales.order.confirm reads OrderConfirmColumn and takes the
         ' order's access column as its license name.
@@ -1115,7 +1115,7 @@ Public NotInheritable Class SilaPermissionCatalog
         Next
     End Sub
 
-    Private Shared Sub AddFinancialTxnResource(result As List(Of SilaPermissionDefinition), ByRef order As Integer)
+    Private Shared Sub AddFinancialTxnResource(result As List(Of VelratoPermissionDefinition), ByRef order As Integer)
         Const resource = FinancialTxnResourceKey
         Dim permissionScope = SilaModuleAccessService.PermissionScope(FinancialTxnColumn)
         ' Each row holds the key suffix, caption, action, legacy column, shadow-refinable flag and

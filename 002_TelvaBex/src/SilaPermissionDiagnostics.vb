@@ -20,9 +20,9 @@ Public NotInheritable Class SilaPermissionDiagnostics
     End Sub
 
     ''' <summary>يفسر لكل صلاحية في الكتالوج لماذا هي مسموحة أو ممنوعة للمستخدم.</summary>
-    Public Shared Function ExplainUser(userNo As Long, Optional connectionString As String = Nothing) As List(Of SilaPermissionExplanation)
+    Public Shared Function ExplainUser(userNo As Long, Optional connectionString As String = Nothing) As List(Of VelratoPermissionExplanation)
         Dim subject = SilaPermissionSubject.ForUser(userNo, LoadLegacyRow(userNo, connectionString), SilaPermissionEvaluator.LoadSnapshot(userNo))
-        Dim result As New List(Of SilaPermissionExplanation)()
+        Dim result As New List(Of VelratoPermissionExplanation)()
         For Each definition In SilaPermissionCatalog.All
             Dim decision = SilaPermissionEvaluator.EvaluateFor(subject, definition.PermissionKey, True)
             result.Add(BuildExplanation(definition, decision))
@@ -32,8 +32,8 @@ Public NotInheritable Class SilaPermissionDiagnostics
     End Function
 
     ''' <summary>يبني صف التفسير من قرار المحرك ومن غياب الترخيص عن الوحدة.</summary>
-    Friend Shared Function BuildExplanation(definition As SilaPermissionDefinition,
-                                            decision As SilaPermissionDecision) As SilaPermissionExplanation
+    Friend Shared Function BuildExplanation(definition As VelratoPermissionDefinition,
+                                            decision As VelratoPermissionDecision) As VelratoPermissionExplanation
         Dim reason = If(decision Is Nothing, "UnknownPermission", decision.Reason)
         ' The engine reports a single ScopeUnavailable reason. Here it is split into
         ' ActivityHidden when the licence includes the module scope, and LicenseUnavailable
@@ -47,7 +47,7 @@ Public NotInheritable Class SilaPermissionDiagnostics
         Dim unavailable = reason = "ActivityHidden" OrElse reason = "LicenseUnavailable" OrElse reason = "LicenseDenied"
         Dim fullCaption = If(String.IsNullOrWhiteSpace(definition.FullCaption), definition.Caption, definition.FullCaption)
         Dim legacyFields = String.Join("، ", definition.LegacyFields)
-        Return New SilaPermissionExplanation With {
+        Return New VelratoPermissionExplanation With {
             .PermissionKey = definition.PermissionKey,
             .AppCaption = definition.ModuleCaption,
             .FullCaption = fullCaption,
@@ -134,8 +134,8 @@ Public NotInheritable Class SilaPermissionDiagnostics
     ''' يتغير سلوك النظام خلال الفحص. المقارنة لا تفرض تساوي التدبير بل
     ''' تحسب النتيجة النهائية: مستند لا يتحقق شرطه لا يعتبر تناقضاً.
     ''' </summary>
-    Public Shared Function BuildEquivalenceReport(Optional connectionString As String = Nothing) As SilaPermissionEquivalenceReport
-        Dim report As New SilaPermissionEquivalenceReport()
+    Public Shared Function BuildEquivalenceReport(Optional connectionString As String = Nothing) As VelratoPermissionEquivalenceReport
+        Dim report As New VelratoPermissionEquivalenceReport()
         Dim database = SilaPermissionV2SchemaService.ResolveConnectionString(connectionString)
         If String.IsNullOrWhiteSpace(database) Then
             report.ErrorMessage = "لا يوجد اتصال بقاعدة البيانات."

@@ -31,8 +31,8 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
                     OrElse context.Expected.CompanyInstance <> expected.CompanyInstance Then
                 Throw Invalid("CURRENT_INTENT_TRANSACTION_OWNER_REQUIRED")
             End If
-            For Each definition As SilaPermissionDefinition In SilaPermissionCatalog.All _
-                    .Where(Function(row As SilaPermissionDefinition) row.RequiresReadPermission)
+            For Each definition As VelratoPermissionDefinition In SilaPermissionCatalog.All _
+                    .Where(Function(row As VelratoPermissionDefinition) row.RequiresReadPermission)
                 Dim expectedVersion As Integer = 0
                 Dim loadedVersion As Integer = 0
                 ' TryGetValue leaves 0 when a key is missing. A key absent from both
@@ -57,7 +57,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
             ' case-insensitively. Records whose key is not in the catalog are still indexed,
             ' so they can supply an old revision, but they never produce a decision.
             recordsByPermission.Add(record.Fields("key"), record)
-            Dim definition As SilaPermissionDefinition =
+            Dim definition As VelratoPermissionDefinition =
                 SilaPermissionCatalog.Find(record.Fields("key"))
             If definition Is Nothing Then Continue For
             Dim loadedVersion, committedVersion As Integer

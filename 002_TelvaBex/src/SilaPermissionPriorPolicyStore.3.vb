@@ -131,7 +131,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
 
         Dim company As String = capture.CompanyInstance.ToString("N")
         ' The ordinal sort gives the same record order on every run.
-        Dim orderedPermissions As List(Of SilaPermissionDefinition) = SilaPermissionCatalog.All.OrderBy(Function(item) item.PermissionKey, StringComparer.Ordinal).ToList()
+        Dim orderedPermissions As List(Of VelratoPermissionDefinition) = SilaPermissionCatalog.All.OrderBy(Function(item) item.PermissionKey, StringComparer.Ordinal).ToList()
         ' Keys are stored lowercased, so two keys that differ only in case would produce colliding
         ' records.
         If orderedPermissions.Select(Function(item) item.PermissionKey).Distinct(StringComparer.OrdinalIgnoreCase).Count() <> orderedPermissions.Count Then Throw Invalid("DUPLICATE_CATALOG_PERMISSION")
@@ -149,10 +149,10 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
             Dim hasLegacyGrant As Boolean = (HasColumns(capture.Grants, "GroupNo") AndAlso capture.Grants.AsEnumerable().Any(Function(item) Convert.ToInt64(item("GroupNo"), CultureInfo.InvariantCulture) = groupNo)) OrElse (HasColumns(capture.Scopes, "PrincipalType", "PrincipalID", "ResourceKey") AndAlso capture.Scopes.AsEnumerable().Any(Function(item) Convert.ToInt32(item("PrincipalType"), CultureInfo.InvariantCulture) = 1 AndAlso Convert.ToInt64(item("PrincipalID"), CultureInfo.InvariantCulture) = groupNo))
             If hasLegacyGrant Then permissionGroups.Add(groupNo)
 
-            For Each permission As SilaPermissionDefinition In orderedPermissions
+            For Each permission As VelratoPermissionDefinition In orderedPermissions
                 ' The definition named by SeedFromKey supplies the legacy value when the catalog
                 ' has it. The record is still stored under the permission's own key.
-                Dim operational As SilaPermissionDefinition = If(String.IsNullOrEmpty(permission.SeedFromKey), permission, If(SilaPermissionCatalog.Find(permission.SeedFromKey), permission))
+                Dim operational As VelratoPermissionDefinition = If(String.IsNullOrEmpty(permission.SeedFromKey), permission, If(SilaPermissionCatalog.Find(permission.SeedFromKey), permission))
                 Dim existingAllow As Boolean? = ExistingCompatibility(compatibilityByGroup, groupNo, operational)
                 ' When a stored compatibility value exists, both d0 and d1 take it. Otherwise each
                 ' is read from the legacy role row, with the flag False for d0 and True for d1.
@@ -193,7 +193,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
             If HasColumns(capture.OverrideRows, "UserNo", "PermissionKey", "Effect", "UpdatedAt", "UpdatedBy") Then
                 For Each row As DataRow In capture.OverrideRows.AsEnumerable().Where(Function(item) Convert.ToInt64(item("UserNo"), CultureInfo.InvariantCulture) = userNo)
                     Dim permissionKey As String = Convert.ToString(row("PermissionKey"), CultureInfo.InvariantCulture)
-                    Dim permission As SilaPermissionDefinition = SilaPermissionCatalog.Find(permissionKey)
+                    Dim permission As VelratoPermissionDefinition = SilaPermissionCatalog.Find(permissionKey)
                     ' Overrides whose key is not in the catalog are skipped. So are those where
                     ' Find returns a definition under a different key. Neither kind is counted.
                     If permission Is Nothing OrElse Not String.Equals(permissionKey, permission.PermissionKey, StringComparison.OrdinalIgnoreCase) Then Continue For
@@ -214,7 +214,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
                     ' A non-container action other than Access also needs the module's Access
                     ' container to be effective for the user.
                     If compatibilityBacked AndAlso Not permission.IsContainer AndAlso Not String.Equals(permission.ActionName, "Access", StringComparison.OrdinalIgnoreCase) Then
-                        Dim enforcedTarget As SilaPermissionDefinition = SilaPermissionCatalog.All.FirstOrDefault(Function(item) item.IsContainer AndAlso String.Equals(item.ActionName, "Access", StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(item.ModuleKey, permission.ModuleKey, StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(item.DepartmentKey, permission.DepartmentKey, StringComparison.OrdinalIgnoreCase))
+                        Dim enforcedTarget As VelratoPermissionDefinition = SilaPermissionCatalog.All.FirstOrDefault(Function(item) item.IsContainer AndAlso String.Equals(item.ActionName, "Access", StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(item.ModuleKey, permission.ModuleKey, StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(item.DepartmentKey, permission.DepartmentKey, StringComparison.OrdinalIgnoreCase))
                         compatibilityBacked = enforcedTarget IsNot Nothing AndAlso CapturedEnforcedAction(capture, userNo, groups, enforcedTarget.PermissionKey)
                     End If
                     ' The witness ties the effect to the company, the user instance, the

@@ -60,7 +60,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
     ''' listed, and is kept apart from False.
     ''' </summary>
     Private Shared Function ExistingCompatibility(index As IDictionary(Of String, Dictionary(Of String, Boolean)), _
-        groupNo As Long, definition As SilaPermissionDefinition) As Boolean?
+        groupNo As Long, definition As VelratoPermissionDefinition) As Boolean?
         Dim actions As Dictionary(Of String, Boolean) = Nothing
         If Not index.TryGetValue(groupNo.ToString(Globalization.CultureInfo.InvariantCulture) & ":" & definition.ResourceKey, actions) Then Return Nothing
         Dim granted As Boolean

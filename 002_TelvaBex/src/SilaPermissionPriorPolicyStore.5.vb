@@ -7,11 +7,11 @@ Imports System.Text
 
 Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
 
-    Friend Shared Function ValidateActionContractReviewIntents(connection As SqlConnection, transaction As SqlTransaction, groupNo As Long, reviewedResources As IEnumerable(Of String), expectedProfiles As IDictionary(Of String, Integer), expected As SilaPermissionRoleEditStamp, intents As IEnumerable(Of SilaActionContractReviewIntent)) As Dictionary(Of String, SilaActionContractReviewIntent)
+    Friend Shared Function ValidateActionContractReviewIntents(connection As SqlConnection, transaction As SqlTransaction, groupNo As Long, reviewedResources As IEnumerable(Of String), expectedProfiles As IDictionary(Of String, Integer), expected As SilaPermissionRoleEditStamp, intents As IEnumerable(Of VelratoActionContractReviewIntent)) As Dictionary(Of String, VelratoActionContractReviewIntent)
         RequireTransaction(connection, transaction)
         If expected Is Nothing Then Throw Invalid("ACTION_CONTRACT_EDIT_STAMP")
         Dim reviewed As New HashSet(Of String)(If(reviewedResources, Enumerable.Empty(Of String)()), StringComparer.OrdinalIgnoreCase)
-        Dim accepted As New Dictionary(Of String, SilaActionContractReviewIntent)(StringComparer.OrdinalIgnoreCase)
+        Dim accepted As New Dictionary(Of String, VelratoActionContractReviewIntent)(StringComparer.OrdinalIgnoreCase)
         ' indexed holds metadata records keyed by IndexPrefix plus storage key, and seeded holds
         ' the raw rows for the profile lookup.
         Dim indexed = IndexMetadata(ReadTable(connection, transaction, SeededTable))
@@ -20,7 +20,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
         ' keys use throughout.
         Dim instance = expected.RoleInstance.ToString("N")
         ' ToArray enumerates the intents once, before any check runs.
-        For Each intent In If(intents, Enumerable.Empty(Of SilaActionContractReviewIntent)()).ToArray()
+        For Each intent In If(intents, Enumerable.Empty(Of VelratoActionContractReviewIntent)()).ToArray()
             If intent Is Nothing Then Throw Invalid("ACTION_CONTRACT_REVIEW_REQUIRED")
             Dim resource As String = intent.ResourceKey
             ' An intent must name a reviewed resource and appear only once. One stray or duplicate
@@ -62,7 +62,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
         Return accepted
     End Function
 
-    Friend Shared Sub CommitActionContractReview(connection As SqlConnection, transaction As SqlTransaction, groupNo As Long, intent As SilaActionContractReviewIntent, committedProfileVersion As Integer, expected As SilaPermissionRoleEditStamp)
+    Friend Shared Sub CommitActionContractReview(connection As SqlConnection, transaction As SqlTransaction, groupNo As Long, intent As VelratoActionContractReviewIntent, committedProfileVersion As Integer, expected As SilaPermissionRoleEditStamp)
         RequireTransaction(connection, transaction)
         ' The committed profile version must be exactly one above the version the review was based
         ' on. An intent reviewed at profile 4 commits only as 5. Zero or negative versions are

@@ -20,7 +20,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
         Dim row As DataRow = ReadTable(connection, transaction, "TblSecurity").AsEnumerable().Single(
             Function(item) Long.Parse(item.Field(Of String)("GroupNo")) = groupNo)
         ' Ordinal key order gives the writes the same order on every call.
-        Dim definitions As List(Of SilaPermissionDefinition) = SilaPermissionCatalog.All.OrderBy(Function(item) item.PermissionKey, StringComparer.Ordinal).ToList()
+        Dim definitions As List(Of VelratoPermissionDefinition) = SilaPermissionCatalog.All.OrderBy(Function(item) item.PermissionKey, StringComparer.Ordinal).ToList()
         ' Guards the increment below from overflowing. For example, a stamp revision of 5 gives
         ' head 6.
         If expected.ReplacementRevision = Integer.MaxValue Then Throw Invalid("REVISION_EXHAUSTED")
@@ -30,7 +30,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
         Dim metadata As Dictionary(Of String, SilaPermissionPriorMetadata) =
             IndexMetadata(ReadTable(connection, transaction, SeededTable))
 
-        For Each definition As SilaPermissionDefinition In definitions
+        For Each definition As VelratoPermissionDefinition In definitions
             Dim permissionKey As String = definition.PermissionKey.ToLowerInvariant()
             Dim predecessor As SilaPermissionPriorMetadata = Nothing
             ' Each record's revision follows its predecessor, and the predecessor's revision is
@@ -124,10 +124,10 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
         End Using
         Dim roleRow As DataRow = roleTable.AsEnumerable().Single(
             Function(item) Long.Parse(item.Field(Of String)("GroupNo")) = groupNo)
-        Dim definitions As List(Of SilaPermissionDefinition) = SilaPermissionCatalog.All.ToList()
+        Dim definitions As List(Of VelratoPermissionDefinition) = SilaPermissionCatalog.All.ToList()
         Dim metadataTable As DataTable = NewMetadataBuffer()
         Dim capture As New SilaPermissionPriorCapture() With {.MetadataBuffer = metadataTable}
-        For Each definition As SilaPermissionDefinition In definitions
+        For Each definition As VelratoPermissionDefinition In definitions
             InsertInitial(capture, 1, groupNo,
                 SilaPermissionPriorPolicy.CreateRecord("LC", 1, groupNo, 1,
                     Fields("r", roleInstance.ToString("N"), "c", companyRecord.Fields("c"),

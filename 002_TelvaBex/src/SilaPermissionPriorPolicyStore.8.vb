@@ -54,7 +54,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
     End Class
 
     Friend NotInheritable Class dwd
-        Public amoo As SilaPermissionDefinition
+        Public amoo As VelratoPermissionDefinition
         Public amop As dwc
 
         ''' <summary>
@@ -95,7 +95,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
             Return Convert.ToInt64(item("GroupNo"), CultureInfo.InvariantCulture) = amot
         End Function
 
-        Friend Function amow(definition As SilaPermissionDefinition) As Boolean
+        Friend Function amow(definition As VelratoPermissionDefinition) As Boolean
             ' The answer comes from the single row held in amou. amou must be set before use.
             Return SilaPermissionV2SchemaService.LegacyAllowed(amou, definition, False)
         End Function
@@ -160,7 +160,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
             End If
         End Sub
 
-        Friend Function amph(item As SilaPermissionDefinition) As Boolean
+        Friend Function amph(item As VelratoPermissionDefinition) As Boolean
             ' The action code ampf is passed unchanged to the contract check.
             Return SilaPermissionActionContract.SupportsDefinition(item, ampf)
         End Function
@@ -245,7 +245,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
         ''' Returns Nothing when definition is Nothing or its key is absent. Otherwise useDefault
         ''' picks Item2 and False picks Item1.
         ''' </summary>
-        Friend Function ampx(definition As SilaPermissionDefinition, useDefault As Boolean) As Boolean?
+        Friend Function ampx(definition As VelratoPermissionDefinition, useDefault As Boolean) As Boolean?
             Dim result As Boolean?
             Dim entry As Tuple(Of Boolean, Boolean) = Nothing
             ' How key case is handled depends on the comparer the dictionary was built with.

@@ -27,7 +27,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
         ' grant then fails with FULL_GRANT_NATIVE_COMMAND_REQUIRED.
         If expected Is Nothing OrElse versions Is Nothing Then Return Nothing
         Dim actor = SilaWorkspaceAuthorizationService.CurrentUserNumber()
-        Dim session = SilaSessionContext.Current
+        Dim session = VelratoSessionContext.Current
         ' A negative number means no current user, and the session must belong to that same user.
         If actor < 0 OrElse session.UserNumber <> actor Then Throw Invalid("CURRENT_INTENT_EDITOR_SESSION_REQUIRED")
         ' The catalogue-wide stamp lists every catalogue key, so it covers any later selection.
@@ -48,12 +48,12 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
             scope.UnionWith(prior.RequestedKeys)
         End If
         Dim actor = SilaWorkspaceAuthorizationService.CurrentUserNumber()
-        Dim session = SilaSessionContext.Current
+        Dim session = VelratoSessionContext.Current
         AssertCurrentIntentEditorSession(actor, session, session.CacheKey)
         Return New SilaPermissionFullGrantCommandStamp(expected, versions, actor, session, scope, False)
     End Function
 
-    Private Shared Sub AssertCurrentIntentEditorSession(actor As Long, session As SilaSessionContext, sessionKey As String)
+    Private Shared Sub AssertCurrentIntentEditorSession(actor As Long, session As VelratoSessionContext, sessionKey As String)
         ' Fails if the user changed, the session now belongs to someone else, or the session cache
         ' key differs from the one captured.
         If actor < 0 OrElse session Is Nothing OrElse actor <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse session.UserNumber <> actor OrElse sessionKey <> session.CacheKey Then Throw Invalid("CURRENT_INTENT_EDITOR_SESSION_CHANGED")
@@ -98,7 +98,7 @@ Partial Friend NotInheritable Class SilaPermissionPriorPolicyStore
             End Using
         End If
         Dim actor = SilaWorkspaceAuthorizationService.CurrentUserNumber()
-        Dim session = SilaSessionContext.Current
+        Dim session = VelratoSessionContext.Current
         AssertCurrentIntentEditorSession(actor, session, session.CacheKey)
         Dim source = SilaPermissionV2SchemaService.ResolveConnectionString(Nothing)
         Dim observed = CurrentNativeGeneration(source, actor)

@@ -165,13 +165,13 @@ Public NotInheritable Class SilaPermissionService
         Return dst
     End Function
 
-    Public Shared Function FilterSheetOptions(options As List(Of SilaSuggestionOption), Optional logContext As SilaAiLogContext = Nothing) As List(Of SilaSuggestionOption)
-        If options Is Nothing Then Return New List(Of SilaSuggestionOption)()
+    Public Shared Function FilterSheetOptions(options As List(Of VelratoSuggestionOption), Optional logContext As SilaAiLogContext = Nothing) As List(Of VelratoSuggestionOption)
+        If options Is Nothing Then Return New List(Of VelratoSuggestionOption)()
 
         Dim session As SilaTelegramAuthSession = Nothing
         If Not TryGetCurrentSession(session, logContext) Then Return options
 
-        Dim dst As New List(Of SilaSuggestionOption)()
+        Dim dst As New List(Of VelratoSuggestionOption)()
         For Each option1 In options
             ' Options without a positive EntityId are dropped, and EntityId is checked as a
             ' SheetID.

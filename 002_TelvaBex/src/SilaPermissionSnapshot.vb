@@ -18,10 +18,10 @@ Public NotInheritable Class SilaRoleSnapshot
     Public Property LegacyShowAllDocuments As Boolean
     Public Property LegacyColumns As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
     Public Property LegacyAllowedFields As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-    Friend Property NativeLegacyCapacity As Func(Of SilaPermissionDefinition, Boolean, Boolean?)
+    Friend Property NativeLegacyCapacity As Func(Of VelratoPermissionDefinition, Boolean, Boolean?)
     Friend Property ReplacementKeys As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
-    Friend Function LiveLegacyCapacity(definition As SilaPermissionDefinition, defaultAllowed As Boolean) As Boolean
+    Friend Function LiveLegacyCapacity(definition As VelratoPermissionDefinition, defaultAllowed As Boolean) As Boolean
         If definition Is Nothing OrElse definition.LegacyFields Is Nothing OrElse definition.LegacyFields.Length = 0 Then Return defaultAllowed
         Dim fields = definition.LegacyFields.
             Where(Function([field]) LegacyColumns.Contains([field])).ToArray()
@@ -84,7 +84,7 @@ Friend NotInheritable Class SilaPermissionSnapshot
     Public Property UserScopes As New Dictionary(Of String, SilaPermissionDataScope)(StringComparer.OrdinalIgnoreCase)
     Public Property LegacyRoleColumns As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
     Public Property LegacyRoleAllowedFields As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-    Friend Property PriorPolicyEvidence As SilaPriorPolicyEvidence
+    Friend Property PriorPolicyEvidence As VelratoPriorPolicyEvidence
     Friend Property NativeSourceBinding As String
     Friend Property NativeUserInstance As Guid
 End Class

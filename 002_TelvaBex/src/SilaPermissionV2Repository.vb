@@ -209,9 +209,9 @@ Public NotInheritable Class SilaPermissionV2Repository
                                                               reviewedResourceKeys As IEnumerable(Of String),
                                                               expectedProfileVersions As IDictionary(Of String, Integer),
                                                               expectedRoleStamp As SilaPermissionRoleEditStamp,
-                                                              actionReviewIntents As IEnumerable(Of SilaActionContractReviewIntent)) As Dictionary(Of String, Integer)
+                                                              actionReviewIntents As IEnumerable(Of VelratoActionContractReviewIntent)) As Dictionary(Of String, Integer)
         ' S-C129 requires an explicit action-contract envelope; legacy screen saves must not imply action approval.
-        Dim envelope = If(actionReviewIntents, Enumerable.Empty(Of SilaActionContractReviewIntent)()).ToArray()
+        Dim envelope = If(actionReviewIntents, Enumerable.Empty(Of VelratoActionContractReviewIntent)()).ToArray()
         ' Nothing and an empty list are both rejected before any database work.
         If envelope.Length = 0 Then Throw New InvalidOperationException("PERMISSION_PRIOR_ACTION_CONTRACT_REVIEW_REQUIRED")
         Return SaveRoleManagedCore(connection, transaction, groupNo, allowedPermissionKeys, managedPermissionKeys, scopes, managedResourceKeys, actorUserNo, reviewedResourceKeys, expectedProfileVersions, expectedRoleStamp, envelope)
@@ -232,7 +232,7 @@ Public NotInheritable Class SilaPermissionV2Repository
                                                 reviewedResourceKeys As IEnumerable(Of String),
                                                 expectedProfileVersions As IDictionary(Of String, Integer),
                                                 expectedRoleStamp As SilaPermissionRoleEditStamp,
-                                                actionReviewIntents As IEnumerable(Of SilaActionContractReviewIntent),
+                                                actionReviewIntents As IEnumerable(Of VelratoActionContractReviewIntent),
                                                 Optional keyOnlyChanges As IDictionary(Of String, Boolean) = Nothing,
                                                 Optional expectedKeyOnlyStates As IDictionary(Of String, SilaPermissionRoleKeyEditState) = Nothing) As Dictionary(Of String, Integer)
         ' Keep hidden legacy screens from deleting their own permissions during a managed save.
@@ -623,7 +623,7 @@ Public NotInheritable Class SilaPermissionV2Repository
     ''' this row. Definitions without an action name are skipped.
     ''' </summary>
     Private Shared Function BuildLegacyCompatPayload(securityRow As DataRow,
-                                                     definitions As List(Of SilaPermissionDefinition)) As String
+                                                     definitions As List(Of VelratoPermissionDefinition)) As String
         Dim compatibility As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
         For Each definition In definitions
             If String.IsNullOrWhiteSpace(definition.ActionName) Then Continue For

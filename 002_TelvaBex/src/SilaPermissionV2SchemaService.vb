@@ -327,7 +327,7 @@ Public NotInheritable Class SilaPermissionV2SchemaService
                 ' Container entries are included only when they carry legacy fields. With
                 ' defaultAllowed False, a definition whose legacy columns are all absent is not
                 ' granted.
-                For Each definition As SilaPermissionDefinition In SilaPermissionCatalog.All.Where(Function(item) Not item.IsContainer OrElse item.LegacyFields.Length > 0)
+                For Each definition As VelratoPermissionDefinition In SilaPermissionCatalog.All.Where(Function(item) Not item.IsContainer OrElse item.LegacyFields.Length > 0)
                     If LegacyAllowed(row, definition, defaultAllowed:=False) Then InsertGrant(connection, transaction, groupNo, definition.PermissionKey, 0)
                 Next
 
@@ -482,7 +482,7 @@ Public NotInheritable Class SilaPermissionV2SchemaService
         End Using
 
         Dim granted As Integer = 0
-        For Each definition As SilaPermissionDefinition In SilaPermissionCatalog.All.
+        For Each definition As VelratoPermissionDefinition In SilaPermissionCatalog.All.
             Where(Function(item) item.BackfillVersion = version AndAlso item.LegacyFields.Length = 1)
             Dim legacyField As String = definition.LegacyFields(0)
             If Not columns.Contains(legacyField) Then Continue For
@@ -529,7 +529,7 @@ Public NotInheritable Class SilaPermissionV2SchemaService
                      "SELECT CASE WHEN OBJECT_ID(N'dbo.TblSecurityPermission',N'U') IS NULL THEN 0 ELSE 1 END") = 0 Then Return -1
 
         Dim granted As Integer = 0
-        For Each definition As SilaPermissionDefinition In SilaPermissionCatalog.All.
+        For Each definition As VelratoPermissionDefinition In SilaPermissionCatalog.All.
             Where(Function(item) Not String.IsNullOrEmpty(item.SeedFromKey) AndAlso item.BackfillVersion = 0)
             Using command As New SqlCommand("INSERT dbo.TblSecurityPermission(GroupNo,PermissionKey,IsAllowed,UpdatedBy) " &
                                             "SELECT p.GroupNo,@key,1,0 FROM dbo.TblSecurityPermission p " &
@@ -574,7 +574,7 @@ Public NotInheritable Class SilaPermissionV2SchemaService
             End Using
         End Using
 
-        Dim lateDefinitions As List(Of SilaPermissionDefinition) = SilaPermissionCatalog.All.
+        Dim lateDefinitions As List(Of VelratoPermissionDefinition) = SilaPermissionCatalog.All.
             Where(Function(item) item.BackfillVersion >= 1024 AndAlso
                                   String.IsNullOrEmpty(item.SeedFromKey) AndAlso
                                   item.LegacyFields.Length = 1).
@@ -589,7 +589,7 @@ Public NotInheritable Class SilaPermissionV2SchemaService
                          "@version",
                          migrationVersion) > 0 Then Continue For
 
-            Dim definitions As List(Of SilaPermissionDefinition) = lateDefinitions.
+            Dim definitions As List(Of VelratoPermissionDefinition) = lateDefinitions.
                 Where(Function(item) item.BackfillVersion = migrationVersion).
                 ToList()
             ' A version missing any legacy column is skipped without a record, so it runs on a
@@ -598,7 +598,7 @@ Public NotInheritable Class SilaPermissionV2SchemaService
             If definitions.Any(Function(item) Not columns.Contains(item.LegacyFields(0))) Then Continue For
 
             Dim phaseGranted As Integer = 0
-            For Each definition As SilaPermissionDefinition In definitions
+            For Each definition As VelratoPermissionDefinition In definitions
                 Dim legacyField As String = definition.LegacyFields(0)
                 Dim safeField As String = "[" & legacyField.Replace("]", "]]") & "]"
                 Using command As New SqlCommand("INSERT dbo.TblSecurityPermission(GroupNo,PermissionKey,IsAllowed,UpdatedBy) " &
@@ -634,7 +634,7 @@ Public NotInheritable Class SilaPermissionV2SchemaService
     ''' returned. Example: fields A=1 and B=0 give True for any and False when all are required.
     ''' </summary>
     Friend Shared Function LegacyAllowed(ByVal row As DataRow,
-                                         ByVal definition As SilaPermissionDefinition,
+                                         ByVal definition As VelratoPermissionDefinition,
                                          ByVal defaultAllowed As Boolean) As Boolean
         If definition Is Nothing OrElse definition.LegacyFields Is Nothing OrElse definition.LegacyFields.Length = 0 Then Return defaultAllowed
         Dim fields As String() = definition.LegacyFields.

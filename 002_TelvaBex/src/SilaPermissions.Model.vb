@@ -27,7 +27,7 @@ Public NotInheritable Class SilaWorkOrderEditRecordContext
 
     Public Shared Function TryCreate(row As DataRow,
                                      expectedOrderID As Long,
-                                     ByRef context As SilaPermissionContext) As Boolean
+                                     ByRef context As VelratoPermissionContext) As Boolean
         ' Cleared first so that every False return leaves the caller holding Nothing, never a
         ' partly built context.
         context = Nothing
@@ -88,7 +88,7 @@ Public NotInheritable Class SilaWorkOrderEditRecordContext
                 End If
             End If
         End If
-        context = New SilaPermissionContext With {
+        context = New VelratoPermissionContext With {
             .ResourceKey = definition.ResourceKey,
             .OwnerUserNo = saveUser,
             .LegacyWorkOrderNonNullTreeAccess = legacyWorkOrderNonNullTreeAccess = 1}
@@ -113,7 +113,7 @@ Public NotInheritable Class SilaInvoicePrintRecordContext
                                      expectedInvoiceID As Long,
                                      expectedSheetID As Long,
                                      expectedDocumentType As Long,
-                                     ByRef context As SilaPermissionContext) As Boolean
+                                     ByRef context As VelratoPermissionContext) As Boolean
         context = Nothing
         If row Is Nothing OrElse row.RowState = DataRowState.Deleted OrElse
            expectedInvoiceID <= 0 OrElse expectedSheetID <= 0 Then Return False
@@ -133,7 +133,7 @@ Public NotInheritable Class SilaInvoicePrintRecordContext
             SilaPermissionCatalog.DocumentPermissionKey(invoiceType, "Print"))
         If definition Is Nothing Then Return False
 
-        context = New SilaPermissionContext With {
+        context = New VelratoPermissionContext With {
             .ResourceKey = definition.ResourceKey,
             .OwnerUserNo = owner,
             .SheetID = documentType
@@ -196,7 +196,7 @@ Public NotInheritable Class SilaRoleResourceInput
     ''' capacity of the current actor for a target's legacy permission key.
     ''' Returning Nothing means no native capacity was proven.
     ''' </summary>
-    Public Property NativeLegacyCapacity As Func(Of SilaPermissionDefinition, Boolean, Boolean?)
+    Public Property NativeLegacyCapacity As Func(Of VelratoPermissionDefinition, Boolean, Boolean?)
 
     ''' <summary>
     ''' Legacy screen keys that this role's admin screen selected or declined
@@ -410,9 +410,9 @@ Public NotInheritable Class SilaPermissionSubjectEvidence
     Public Property AvailabilityAllowed As Boolean = True
     Public Property LicenceAllowed As Boolean = True
     ''' <summary>Captured legacy role answer; the model stays persistence- and UI-free.</summary>
-    Public Property LegacySubjectFallback As Func(Of SilaPermissionDefinition, Boolean)
+    Public Property LegacySubjectFallback As Func(Of VelratoPermissionDefinition, Boolean)
     ''' <summary>Per-(user, resource) proof for the gradual prior-true migration.</summary>
-    Public Property PriorPolicyEvidence As SilaPriorPolicyEvidence
+    Public Property PriorPolicyEvidence As VelratoPriorPolicyEvidence
 End Class
 
 ''' <summary>

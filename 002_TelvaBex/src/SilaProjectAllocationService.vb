@@ -19,8 +19,8 @@ Public NotInheritable Class SilaProjectAllocationService
     ''' Unions one SELECT per requested kind, newest first, capped at MaxRows. Kind must be one of
     ''' the Kind constants so at least one SELECT is added.
     ''' </summary>
-    Public Shared Function ReadDocuments(ByVal cs As String, ByVal filter As SilaProjectAllocationFilter) As DataTable
-        If filter Is Nothing Then filter = New SilaProjectAllocationFilter()
+    Public Shared Function ReadDocuments(ByVal cs As String, ByVal filter As VelratoProjectAllocationFilter) As DataTable
+        If filter Is Nothing Then filter = New VelratoProjectAllocationFilter()
         Dim selectSql = New List(Of String)()
 
         If filter.Kind = KindAll OrElse filter.Kind = KindInvoices Then
@@ -148,7 +148,7 @@ Public NotInheritable Class SilaProjectAllocationService
     ''' A ProjectFilter below 0 applies no project condition, 0 keeps unassigned rows (NULL or 0),
     ''' and above 0 keeps only that project. An empty costColumn skips the cost filter.
     ''' </summary>
-    Private Shared Function Common(ByVal dateColumn As String, ByVal costColumn As String, ByVal projectColumn As String, ByVal filter As SilaProjectAllocationFilter) As String
+    Private Shared Function Common(ByVal dateColumn As String, ByVal costColumn As String, ByVal projectColumn As String, ByVal filter As VelratoProjectAllocationFilter) As String
         Dim text As New StringBuilder()
         If filter.DateFrom.HasValue Then text.Append(" AND " & dateColumn & ">=@from")
         If filter.DateTo.HasValue Then text.Append(" AND " & dateColumn & "<@toNext")

@@ -510,8 +510,8 @@ Public NotInheritable Class SilaProjectItemService
     End Function
 
     ''' <summary>البنود المتجاوزة لمخططها في المشاريع النشطة، مرتبة بالنسبة تنازليًا.</summary>
-    Public Shared Function OverPlannedItems(cs As String, top As Integer) As List(Of SilaProjectItemOverPlan)
-        Dim result As New List(Of SilaProjectItemOverPlan)
+    Public Shared Function OverPlannedItems(cs As String, top As Integer) As List(Of VelratoProjectItemOverPlan)
+        Dim result As New List(Of VelratoProjectItemOverPlan)
         Try
             Dim projects As New List(Of KeyValuePair(Of Long, String))
             Using connection = New SqlConnection(cs)
@@ -538,7 +538,7 @@ Public NotInheritable Class SilaProjectItemService
                 For Each row In BuildVariance(cs, item.Key)
                     ' Key-0 rows (no item or whole project) are never reported.
                     If row.ProjectItemID > 0 AndAlso row.Status = SilaProjectItemStatus.Over Then
-                        result.Add(New SilaProjectItemOverPlan() With {
+                        result.Add(New VelratoProjectItemOverPlan() With {
                             .ProjectID = item.Key,
                             .ProjectName = item.Value,
                             .ProjectItemID = row.ProjectItemID,
@@ -562,8 +562,8 @@ Public NotInheritable Class SilaProjectItemService
     Public Shared Function BuildVariance(cs As String, projectId As Long,
             Optional periodFrom As Date? = Nothing, Optional periodTo As Date? = Nothing,
             Optional branchId As Long = 0L, Optional includeDrafts As Boolean = False,
-            Optional wholeProjectWhenNoItems As Boolean = False) As List(Of SilaProjectItemVariance)
-        Dim result As New List(Of SilaProjectItemVariance)()
+            Optional wholeProjectWhenNoItems As Boolean = False) As List(Of VelratoProjectItemVariance)
+        Dim result As New List(Of VelratoProjectItemVariance)()
         If projectId <= 0 Then Return result
 
         Dim items = ReadItems(cs, projectId, True)
@@ -645,7 +645,7 @@ Public NotInheritable Class SilaProjectItemService
     End Function
 
     Private Shared Function MakeVariance(id As Long, number As String, name As String,
-                                         planned As Decimal, spent As Decimal) As SilaProjectItemVariance
+                                         planned As Decimal, spent As Decimal) As VelratoProjectItemVariance
         Dim pct As Decimal? = Nothing
         If planned > 0D Then
             ' Example: spent 1234.56 against a plan of 1000 gives 123.5, which is Over. pct
@@ -653,7 +653,7 @@ Public NotInheritable Class SilaProjectItemService
             pct = Decimal.Round(spent / planned * 100D, 1, MidpointRounding.AwayFromZero)
         End If
 
-        Return New SilaProjectItemVariance() With {
+        Return New VelratoProjectItemVariance() With {
             .ProjectItemID = id,
             .ItemNo = number,
             .ItemName = name,
@@ -686,19 +686,19 @@ Public NotInheritable Class SilaProjectItemService
     Public Shared Function EvaluateThresholdCrossing(cs As String, projectItemId As Long,
             debitTreeId As Long, creditTreeId As Long,
             amount As Decimal,
-            Optional replacedAmount As Decimal = 0D) As SilaProjectBudgetAlert
+            Optional replacedAmount As Decimal = 0D) As VelratoProjectBudgetAlert
         ' Only positive amounts on real items are checked.
-        If projectItemId <= 0 OrElse amount <= 0D Then Return SilaProjectBudgetAlert.None
+        If projectItemId <= 0 OrElse amount <= 0D Then Return VelratoProjectBudgetAlert.None
 
         Try
             Using connection = New SqlConnection(cs)
                 connection.Open()
-                If Not SchemaReady(connection, Nothing) Then Return SilaProjectBudgetAlert.None
+                If Not SchemaReady(connection, Nothing) Then Return VelratoProjectBudgetAlert.None
 
                 Dim alert = ReadAlertBase(connection, projectItemId)
                 ' Items without a positive plan never alert.
                 If alert Is Nothing OrElse alert.Mode = AlertNone OrElse alert.Planned <= 0D Then
-                    Return SilaProjectBudgetAlert.None
+                    Return VelratoProjectBudgetAlert.None
                 End If
 
                 Dim debitCost = IsCostAccount(connection, cs, debitTreeId)
@@ -707,7 +707,7 @@ Public NotInheritable Class SilaProjectItemService
                 ' 300, gives a net of 200. When both sides are cost accounts they cancel, net
                 ' becomes -replacedAmount, and no alert follows.
                 Dim net As Decimal = If(debitCost, amount, 0D) - If(creditCost, amount, 0D) - replacedAmount
-                If net <= 0D Then Return SilaProjectBudgetAlert.None
+                If net <= 0D Then Return VelratoProjectBudgetAlert.None
 
                 ' Journal checks count draft journal lines in the prior actual
                 ' (includeJournalDrafts True); invoice checks do not.
@@ -715,7 +715,7 @@ Public NotInheritable Class SilaProjectItemService
             End Using
         Catch ex As Exception
             Trace.TraceWarning("PROJECT_BUDGET_CHECK_FAILED " & ex.GetType().Name)
-            Return SilaProjectBudgetAlert.None
+            Return VelratoProjectBudgetAlert.None
         End Try
     End Function
 
@@ -853,32 +853,32 @@ Public NotInheritable Class SilaProjectItemService
 
     ''' <summary>يفحص عبور حدود التنبيه بتكلفة فاتورة على البند.</summary>
     Public Shared Function EvaluateInvoiceCost(cs As String, projectItemId As Long,
-                                               invoiceCost As Decimal) As SilaProjectBudgetAlert
-        If projectItemId <= 0 OrElse invoiceCost <= 0D Then Return SilaProjectBudgetAlert.None
+                                               invoiceCost As Decimal) As VelratoProjectBudgetAlert
+        If projectItemId <= 0 OrElse invoiceCost <= 0D Then Return VelratoProjectBudgetAlert.None
         Try
             Using connection = New SqlConnection(cs)
                 connection.Open()
-                If Not SchemaReady(connection, Nothing) Then Return SilaProjectBudgetAlert.None
+                If Not SchemaReady(connection, Nothing) Then Return VelratoProjectBudgetAlert.None
                 Dim alert = ReadAlertBase(connection, projectItemId)
                 If alert Is Nothing OrElse alert.Mode = AlertNone OrElse alert.Planned <= 0D Then
-                    Return SilaProjectBudgetAlert.None
+                    Return VelratoProjectBudgetAlert.None
                 End If
                 Return Decide(connection, cs, alert, invoiceCost)
             End Using
         Catch ex As Exception
             Trace.TraceWarning("PROJECT_BUDGET_CHECK_FAILED " & ex.GetType().Name)
-            Return SilaProjectBudgetAlert.None
+            Return VelratoProjectBudgetAlert.None
         End Try
     End Function
 
-    Private Shared Function ReadAlertBase(connection As SqlConnection, projectItemId As Long) As SilaProjectBudgetAlert
+    Private Shared Function ReadAlertBase(connection As SqlConnection, projectItemId As Long) As VelratoProjectBudgetAlert
         Using command = New SqlCommand(
             "SELECT TOP(1) i.ProjectID,i.ItemName,ISNULL(p.ProjectName,N'') ProjectName," &
             "i.PlannedCost,i.LastAlertThreshold FROM dbo.TblProjectItem i " &
             "JOIN dbo.TblProject p ON p.ProjectID=i.ProjectID " &
             "WHERE i.ProjectItemID=@id AND i.Del=0", connection)
             command.Parameters.Add("@id", SqlDbType.BigInt).Value = projectItemId
-            Dim alert = New SilaProjectBudgetAlert() With {.ProjectItemID = projectItemId}
+            Dim alert = New VelratoProjectBudgetAlert() With {.ProjectItemID = projectItemId}
             Dim projectId As Long
             Using reader = command.ExecuteReader()
                 If Not reader.Read() Then Return Nothing
@@ -894,8 +894,8 @@ Public NotInheritable Class SilaProjectItemService
     End Function
 
     Private Shared Function Decide(connection As SqlConnection, cs As String,
-                                   alert As SilaProjectBudgetAlert, added As Decimal,
-                                   Optional includeJournalDrafts As Boolean = False) As SilaProjectBudgetAlert
+                                   alert As VelratoProjectBudgetAlert, added As Decimal,
+                                   Optional includeJournalDrafts As Boolean = False) As VelratoProjectBudgetAlert
         Dim projectId = ScalarLong(connection, Nothing,
             "SELECT TOP(1) ProjectID FROM dbo.TblProjectItem WHERE ProjectItemID=@id",
             Param("@id", SqlDbType.BigInt, alert.ProjectItemID))
@@ -924,7 +924,7 @@ Public NotInheritable Class SilaProjectItemService
         ' but still lets the posting through.
         alert.Block = alert.Mode = AlertBlock AndAlso alert.ActualAfter > alert.Planned
 
-        Return If(alert.Warn OrElse alert.Block, alert, SilaProjectBudgetAlert.None)
+        Return If(alert.Warn OrElse alert.Block, alert, VelratoProjectBudgetAlert.None)
     End Function
 
     ''' <summary>وضع التنبيه المحدد للمشروع، وإلا وضع الشركة.</summary>

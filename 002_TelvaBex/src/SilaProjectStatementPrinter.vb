@@ -33,7 +33,7 @@ Public NotInheritable Class SilaProjectStatementPrinter
         ' The user prefix is dropped when no user name is available. The time printed is local.
         values.PrintedBy = (If(userName = "", "", "طبع بواسطة: " & userName & " | ")) &
             DateTime.Now.ToString("yyyy/MM/dd HH:mm", CultureInfo.InvariantCulture)
-        Dim numberFormats = SilaNumberFormat.Capture(cs)
+        Dim numberFormats = VelratoNumberFormat.Capture(cs)
         SilaProjectNumberOutput.ApplySummary(values, statement, numberFormats)
 
         Dim report = New RptProjectStatement()

@@ -1,7 +1,7 @@
 Imports ZaldaTor.Core
 
 Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
-    Inherits SilaWorkspaceModuleDashboardProviderBase
+    Inherits VelratoWorkspaceModuleDashboardProviderBase
     Implements ISilaWorkspacePagedModuleDashboardProvider
 
     Public Const DimensionState As String = "State"
@@ -39,7 +39,7 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
         Public Property HasAccountClass As Boolean
     End Class
 
-    Private Shared Function CaptureScope(context As SilaWorkspaceModuleDashboardContext) As ProjectQueryScope
+    Private Shared Function CaptureScope(context As VelratoWorkspaceModuleDashboardContext) As ProjectQueryScope
         Dim screen As New ProjectQueryScope With {
             .AmountsAllowed = (context Is Nothing OrElse context.CanViewAmounts),
             .IncludeHidden = CanSeeHiddenProjects(),
@@ -73,7 +73,7 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
         End Try
     End Function
 
-    Private Shared Function LoadStaticsAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As Threading.CancellationToken) As Task(Of SilaWorkspaceSectionLoadResult)
+    Private Shared Function LoadStaticsAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As Threading.CancellationToken) As Task(Of SilaWorkspaceSectionLoadResult)
         Return SilaWorkspaceSectionDataLoader.LoadAsync(
             "Projects.Statics",
             "SELECT TOP(1) ISNULL(TreeID_Masrof,0) AS ExpenseRoot,ISNULL(TreeID_MandobMasrof,0) AS Commission,ISNULL(TreeID_AlKhasmAlMasmoh,0) AS Discount,CASE WHEN COL_LENGTH(N'dbo.TblTree',N'AccountClass') IS NULL THEN 0 ELSE 1 END AS HasAccountClass FROM dbo.TblTreeStatic",
@@ -281,7 +281,7 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
         Return "WITH Chain AS (SELECT TreeID AS LeafID,TreeID,TreeParentID,AccountClass,0 AS Depth FROM dbo.TblTree UNION ALL SELECT c.LeafID,p.TreeID,p.TreeParentID,p.AccountClass,c.Depth+1 FROM dbo.TblTree p JOIN Chain c ON p.TreeID=c.TreeParentID WHERE c.Depth<12 AND ISNULL(c.AccountClass,N'')=N'' AND ISNULL(c.TreeParentID,0)>0), PnL AS (SELECT DISTINCT LeafID FROM Chain WHERE AccountClass IN (N'income',N'other_income',N'cost_of_revenue',N'expense',N'depreciation')) SELECT CASE WHEN (SELECT TOP(1) CONVERT(int,ISNULL(EnterProject,0)) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber)=1 THEN (SELECT COUNT(*) FROM dbo.TblQaid q JOIN dbo.TblQaidNo n ON n.QaidID=q.QaidID JOIN dbo.TblSheet s ON s.SheetID=q.DocumentType WHERE q.ProjectID IS NULL AND ISNULL(q.Del,0)=0 AND ISNULL(q.DocumentWait,0)<>1 AND s.DocumentType=11 AND q.TreeID IN (SELECT LeafID FROM PnL)" & DateRange("n.DocumentDate", "@WorkspaceFromDate", "@WorkspaceToDateExclusive") & scope.JournalScope & ")+(SELECT COUNT(*) FROM dbo.TblEsal e JOIN dbo.TblSheet s ON s.SheetID=e.DocumentType WHERE e.ProjectID IS NULL AND ISNULL(e.Del,0)=0 AND s.DocumentType IN (8,9) AND (e.TreeID_ma IN (SELECT LeafID FROM PnL) OR e.TreeID_da IN (SELECT LeafID FROM PnL))" & DateRange("e.DocumentDate", "@WorkspaceFromDate", "@WorkspaceToDateExclusive") & scope.ReceiptScope & ") ELSE -1 END AS UntaggedDocs OPTION(MAXRECURSION 12)"
     End Function
 
-    Private Shared Function SummaryParameters(context As SilaWorkspaceModuleDashboardContext) As SqlClient.SqlParameter()
+    Private Shared Function SummaryParameters(context As VelratoWorkspaceModuleDashboardContext) As SqlClient.SqlParameter()
         ' With no context, the period runs from the first day of the month to today. A
         ' reversed range collapses to a single day.
         Dim fromDate As Date = If(context Is Nothing, New Date(Today.Year, Today.Month, 1), context.FromDate.Date)
@@ -302,7 +302,7 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
         Return "CASE WHEN r.IsLate=1 AND r.IsOverBudget=1 THEN N'متأخر ومتجاوز' WHEN r.IsLate=1 THEN N'متأخر' WHEN r.IsOverBudget=1 THEN N'تجاوز الموازنة' WHEN r.ProjectState=1 THEN N'سليم' ELSE N'—' END"
     End Function
 
-    Private Shared Function DrilldownFilter(context As SilaWorkspaceModuleDashboardContext, dimension As String) As String
+    Private Shared Function DrilldownFilter(context As VelratoWorkspaceModuleDashboardContext, dimension As String) As String
         If context Is Nothing Then Return String.Empty
         Dim value As String = If(context.DrilldownValue, String.Empty).Trim()
         ' Keys and flag values are matched without regard to case. An unknown flag or key adds
@@ -331,7 +331,7 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
         Return String.Empty
     End Function
 
-    Private Shared Function ResolveDimension(context As SilaWorkspaceModuleDashboardContext, amountsAllowed As Boolean) As String
+    Private Shared Function ResolveDimension(context As VelratoWorkspaceModuleDashboardContext, amountsAllowed As Boolean) As String
         Dim requested As String = If(context IsNot Nothing, If(context.AnalysisDimensionKey, String.Empty), String.Empty)
         Dim value As String = requested.Trim()
         ' The profit and customer charts show amounts, so without amount access the chart
@@ -457,7 +457,7 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
         Return alerts
     End Function
 
-    Private Shared Sub AddOverItemAlerts(table As DataTable, items As List(Of SilaProjectItemOverPlan), amountsAllowed As Boolean)
+    Private Shared Sub AddOverItemAlerts(table As DataTable, items As List(Of VelratoProjectItemOverPlan), amountsAllowed As Boolean)
         If table Is Nothing OrElse items Is Nothing Then Return
         For Each item In items.Take(5)
             table.Rows.Add(item.ProjectName & " ◂ " & item.ItemName, If(amountsAllowed, "الفعلي " & item.Actual.ToString("N3", Globalization.CultureInfo.CurrentCulture) & " من مخطط " & item.Planned.ToString("N3", Globalization.CultureInfo.CurrentCulture) & " (" & item.Percent.ToString("N1", Globalization.CultureInfo.CurrentCulture) & "%).", "تجاوز الصرف على البند تكلفته المخططة."), "بنود تجاوزت المخطط", "ProjectID", item.ProjectID.ToString(System.Globalization.CultureInfo.InvariantCulture))
@@ -486,7 +486,7 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
         }
     End Function
 
-    Public Overrides Async Function LoadAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As Threading.CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
+    Public Overrides Async Function LoadAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As Threading.CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
         Dim scope = CaptureScope(context)
         Dim dimension = ResolveDimension(context, scope.AmountsAllowed)
         ' When the feature is off, a placeholder is returned without running any query.
@@ -510,7 +510,7 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
         Dim results = Await Task.WhenAll(figuresTask, untaggedTask)
         Dim figuresResult As SilaWorkspaceSectionLoadResult = results(0)
         Dim untaggedResult As SilaWorkspaceSectionLoadResult = results(1)
-        Dim overItems As List(Of SilaProjectItemOverPlan) = Nothing
+        Dim overItems As List(Of VelratoProjectItemOverPlan) = Nothing
         ' Only cancellation propagates. Any other failure just drops the over-plan item
         ' alerts.
         Try
@@ -527,7 +527,7 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
             .DetailRows = New DataTable(),
             .ChartTitle = ChartTitle(dimension),
             .ChartBinding = New SilaWorkspaceChartBindingDefinition With {.ArgumentMember = "Argument", .ValueMember = "MetricValue", .ArgumentCaption = ChartArgumentCaption(dimension), .ValueCaption = ChartValueCaption(dimension), .ArgumentFormatString = "{A}", .ValueFormatString = If(dimension = DimensionState, "{V:N0}", "{V:N2}")},
-            .AlertsTitle = "تنبيهات المشاريع", .DetailTitle = DetailTitle(), .ChartKind = SilaWorkspaceModuleChartKind.Bar,
+            .AlertsTitle = "تنبيهات المشاريع", .DetailTitle = DetailTitle(), .ChartKind = VelratoWorkspaceModuleChartKind.Bar,
             .EmptyMessage = "لا توجد مشاريع مطابقة."
         }
         ' Columns are set before the failure check, so the grid keeps its layout when an error
@@ -541,15 +541,15 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
         Dim rows = figuresResult.Rows.Rows.Cast(Of DataRow)().ToList()
         Dim previousRevenue As Decimal = rows.Sum(Function(row) Number(row, "PrevNetRevenue"))
         Dim previousCost As Decimal = rows.Sum(Function(row) Number(row, "PrevTotalCost"))
-        Dim availability = If(scope.AmountsAllowed, SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.AmountsHidden)
+        Dim availability = If(scope.AmountsAllowed, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.AmountsHidden)
 
         ' Counts stay available even when amounts are hidden.
-        AddMetric(snapshot, "المشاريع الجارية", rows.Count(Function(row) CInt(Number(row, "ProjectState")) = 1), SilaWorkspaceMetricKind.Count, "ActiveProjects", False, SilaWorkspaceMetricAvailability.Available, "ProjectFlag", "Active", "CurrentState", "COUNT(TblProject) WHERE ProjectState=1", "Project", "")
-        AddMetric(snapshot, "مشاريع متأخرة", rows.Sum(Function(row) Number(row, "IsLate")), SilaWorkspaceMetricKind.Count, "LateProjects", False, SilaWorkspaceMetricAvailability.Available, "ProjectFlag", "Late", "CurrentState", "ProjectState=1 AND DateFinish<today", "Project", "")
-        AddMetric(snapshot, "صافي الإيرادات", rows.Sum(Function(row) Number(row, "NetRevenue")), SilaWorkspaceMetricKind.Amount, "NetRevenue", True, availability, String.Empty, String.Empty, "CurrentPeriod", "SUM(TblFatora.FatoraAlsafy) types 1,22 minus 3 tagged with a project", "Project", "")
-        AddMetric(snapshot, "إجمالي التكلفة", rows.Sum(Function(row) Number(row, "TotalCost")), SilaWorkspaceMetricKind.Amount, "TotalCost", True, availability, String.Empty, String.Empty, "CurrentPeriod", "Cost of sales + materials (15-16) + expense accounts, project statement rules", "Project", "")
-        AddMetric(snapshot, "صافي الربح", rows.Sum(Function(row) Number(row, "NetProfit")), SilaWorkspaceMetricKind.Amount, "NetProfit", True, availability, String.Empty, String.Empty, "CurrentPeriod", "Net revenue - total cost", "Project", "")
-        AddMetric(snapshot, "تجاوزت الموازنة", rows.Sum(Function(row) Number(row, "IsOverBudget")), SilaWorkspaceMetricKind.Count, "OverBudget", False, SilaWorkspaceMetricAvailability.Available, "ProjectFlag", "OverBudget", "Cumulative", "Cost since project start > TblProject.EstimatedCost", "Project", "")
+        AddMetric(snapshot, "المشاريع الجارية", rows.Count(Function(row) CInt(Number(row, "ProjectState")) = 1), VelratoWorkspaceMetricKind.Count, "ActiveProjects", False, VelratoWorkspaceMetricAvailability.Available, "ProjectFlag", "Active", "CurrentState", "COUNT(TblProject) WHERE ProjectState=1", "Project", "")
+        AddMetric(snapshot, "مشاريع متأخرة", rows.Sum(Function(row) Number(row, "IsLate")), VelratoWorkspaceMetricKind.Count, "LateProjects", False, VelratoWorkspaceMetricAvailability.Available, "ProjectFlag", "Late", "CurrentState", "ProjectState=1 AND DateFinish<today", "Project", "")
+        AddMetric(snapshot, "صافي الإيرادات", rows.Sum(Function(row) Number(row, "NetRevenue")), VelratoWorkspaceMetricKind.Amount, "NetRevenue", True, availability, String.Empty, String.Empty, "CurrentPeriod", "SUM(TblFatora.FatoraAlsafy) types 1,22 minus 3 tagged with a project", "Project", "")
+        AddMetric(snapshot, "إجمالي التكلفة", rows.Sum(Function(row) Number(row, "TotalCost")), VelratoWorkspaceMetricKind.Amount, "TotalCost", True, availability, String.Empty, String.Empty, "CurrentPeriod", "Cost of sales + materials (15-16) + expense accounts, project statement rules", "Project", "")
+        AddMetric(snapshot, "صافي الربح", rows.Sum(Function(row) Number(row, "NetProfit")), VelratoWorkspaceMetricKind.Amount, "NetProfit", True, availability, String.Empty, String.Empty, "CurrentPeriod", "Net revenue - total cost", "Project", "")
+        AddMetric(snapshot, "تجاوزت الموازنة", rows.Sum(Function(row) Number(row, "IsOverBudget")), VelratoWorkspaceMetricKind.Count, "OverBudget", False, VelratoWorkspaceMetricAvailability.Available, "ProjectFlag", "OverBudget", "Cumulative", "Cost since project start > TblProject.EstimatedCost", "Project", "")
         ' Comparisons are applied only when amounts are visible, because otherwise the
         ' previous totals come back as NULL.
         If scope.AmountsAllowed Then
@@ -565,12 +565,12 @@ Public NotInheritable Class SilaProjectsWorkspaceDashboardProvider
         Return snapshot
     End Function
 
-    Public Async Function LoadMovementPageAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As Threading.CancellationToken) As Task(Of SilaWorkspaceMovementPage) Implements ISilaWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
+    Public Async Function LoadMovementPageAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As Threading.CancellationToken) As Task(Of VelratoWorkspaceMovementPage) Implements ISilaWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
         Dim scope = CaptureScope(context)
         Dim dimension = ResolveDimension(context, scope.AmountsAllowed)
         ' With the feature off, an empty page is returned. Its page size is at least 1,
         ' defaulting to 100 without a context.
-        If Not Await SilaProjectSettings.IsEnabledCachedAsync(cancellationToken) Then Return New SilaWorkspaceMovementPage With {.PageIndex = 1, .PageSize = Math.Max(1, If(context Is Nothing, 100, context.PageSize))}
+        If Not Await SilaProjectSettings.IsEnabledCachedAsync(cancellationToken) Then Return New VelratoWorkspaceMovementPage With {.PageIndex = 1, .PageSize = Math.Max(1, If(context Is Nothing, 100, context.PageSize))}
         Dim staticsResult As SilaWorkspaceSectionLoadResult = Await LoadStaticsAsync(context, cancellationToken)
         ' The paged list has no error slot, so a statics failure is thrown.
         If Not staticsResult.Succeeded Then Throw New InvalidOperationException("تعذر قراءة حسابات المصروفات للمشاريع.")

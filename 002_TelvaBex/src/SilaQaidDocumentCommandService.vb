@@ -74,7 +74,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
     ''' document is not checked, and a positive value must match the header. It returns "" on
     ''' success or a reason code, and record is set whenever the header was found.
     ''' </summary>
-    Friend Shared Function CheckEditableManual(connection As SqlConnection, transaction As SqlTransaction, qaidID As Long, sheetID As Long, documentID As Long, authorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean), ByRef record As SilaJournalCommandRecordContext) As String
+    Friend Shared Function CheckEditableManual(connection As SqlConnection, transaction As SqlTransaction, qaidID As Long, sheetID As Long, documentID As Long, authorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean), ByRef record As VelratoJournalCommandRecordContext) As String
         record = Nothing
         If qaidID <= 0 OrElse sheetID <= 0 OrElse documentID < 0 OrElse authorize Is Nothing Then Return "INVALID_QAID"
 
@@ -86,7 +86,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         Return ""
     End Function
 
-    Private Shared Function ExecuteEditableLineDelete(source As String, qaidID As Long, sheetID As Long, lineID As Long, authorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean), ByRef treeID As Long, ByRef reasonCode As String) As Boolean
+    Private Shared Function ExecuteEditableLineDelete(source As String, qaidID As Long, sheetID As Long, lineID As Long, authorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean), ByRef treeID As Long, ByRef reasonCode As String) As Boolean
         treeID = 0
         reasonCode = ""
         ' Line IDs must be positive, and this is checked before any connection is opened.
@@ -99,7 +99,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
             Using connection As New SqlConnection(source)
                 connection.Open()
                 Using transaction As SqlTransaction = connection.BeginTransaction(IsolationLevel.Serializable)
-                    Dim header As SilaJournalCommandRecordContext = Nothing
+                    Dim header As VelratoJournalCommandRecordContext = Nothing
                     ' A documentID of 0 is passed first because it is not known yet. Later steps
                     ' pin every statement to the DocumentID that was read here.
                     reasonCode = CheckEditableManual(connection, transaction, qaidID, sheetID, 0, authorize, header)
@@ -140,7 +140,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
                         If Convert.ToInt64(verify.ExecuteScalar()) <> 0 Then reasonCode = "LINE_CHANGED_DURING_DELETE" : Return False
                     End Using
 
-                    Dim current As SilaJournalCommandRecordContext = Nothing
+                    Dim current As VelratoJournalCommandRecordContext = Nothing
                     ' The header is checked again after the delete. It must still be editable and
                     ' authorised, now pinned to the DocumentID read at the start, and keep the
                     ' same identity.
@@ -203,7 +203,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
     ''' existing editable entry. Otherwise the sheet must allow a new entry, and any header the
     ''' caller already created must still be its own pristine draft.
     ''' </summary>
-    Private Shared Function CheckImportBoundary(connection As SqlConnection, transaction As SqlTransaction, sheet As Long, actor As Long, appendQaid As Long, appendDocument As Long, expected As SilaJournalCommandRecordContext, createAuthorize As Func(Of SqlConnection, SqlTransaction, Long, Long, Boolean), editAuthorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean), ByRef actual As SilaJournalCommandRecordContext) As String
+    Private Shared Function CheckImportBoundary(connection As SqlConnection, transaction As SqlTransaction, sheet As Long, actor As Long, appendQaid As Long, appendDocument As Long, expected As VelratoJournalCommandRecordContext, createAuthorize As Func(Of SqlConnection, SqlTransaction, Long, Long, Boolean), editAuthorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean), ByRef actual As VelratoJournalCommandRecordContext) As String
         actual = Nothing
         If appendQaid > 0 Then
             Dim reason As String = CheckEditableManual(connection, transaction, appendQaid, sheet, appendDocument, editAuthorize, actual)
@@ -229,7 +229,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
     ''' and TrySoftDelete passes 0; the sheet actually read is then used for every following
     ''' statement.
     ''' </summary>
-    Private Shared Function ExecuteManualDelete(source As String, qaidID As Long, expectedSheet As Long, authorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean), ByRef reasonCode As String) As Boolean
+    Private Shared Function ExecuteManualDelete(source As String, qaidID As Long, expectedSheet As Long, authorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean), ByRef reasonCode As String) As Boolean
         reasonCode = ""
         ' A negative sheet, a non-positive ID or a missing authoriser is rejected before any
         ' connection is opened.
@@ -240,7 +240,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
             Using connection As New SqlConnection(source)
                 connection.Open()
                 Using transaction As SqlTransaction = connection.BeginTransaction(IsolationLevel.Serializable)
-                    Dim record As SilaJournalCommandRecordContext = ReadManual(connection, transaction, qaidID, expectedSheet)
+                    Dim record As VelratoJournalCommandRecordContext = ReadManual(connection, transaction, qaidID, expectedSheet)
                     If record Is Nothing Then reasonCode = "HEADER_NOT_FOUND" : Return False
                     If record.ReviewedState <> 0 Then reasonCode = "REVIEWED_DOCUMENT" : Return False
                     If record.DeletedState <> 0 Then reasonCode = "DOCUMENT_ALREADY_DELETED" : Return False
@@ -260,7 +260,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
                         If Not HeaderChangedExactlyOnce(headerNoCommand, qaidID) Then reasonCode = "HEADER_NOT_UPDATED" : Return False
                     End Using
 
-                    Dim current As SilaJournalCommandRecordContext = ReadManual(connection, transaction, qaidID, record.SheetID)
+                    Dim current As VelratoJournalCommandRecordContext = ReadManual(connection, transaction, qaidID, record.SheetID)
                     ' After the delete, the header must keep its identity, be unreviewed, and show
                     ' Del=1 with DocumentWait=1.
                     If Not record.SameIdentity(current) OrElse current.ReviewedState <> 0 OrElse current.DeletedState <> 1 OrElse current.DocumentWait <> 1 Then reasonCode = "HEADER_CHANGED_DURING_COMMAND" : Return False
@@ -282,7 +282,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         End Try
     End Function
 
-    Private Shared Function ExecuteManualPosting(source As String, qaidID As Long, sheetID As Long, targetWait As Integer, actor As Long, edits As SilaJournalHeaderEdit, authorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean), ByRef reasonCode As String) As Boolean
+    Private Shared Function ExecuteManualPosting(source As String, qaidID As Long, sheetID As Long, targetWait As Integer, actor As Long, edits As SilaJournalHeaderEdit, authorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean), ByRef reasonCode As String) As Boolean
         ' With no branch authoriser, any header that has a BranchID column is refused with
         ' BRANCH_SCOPE_DENIED.
         Return ExecuteManualPostingCore(source, qaidID, sheetID, targetWait, actor, edits, authorize, Nothing, reasonCode)
@@ -292,7 +292,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
     ''' This opens a Serializable transaction, runs the posting core and commits only when the core
     ''' succeeds.
     ''' </summary>
-    Private Shared Function ExecuteManualPostingCore(source As String, qaidID As Long, sheetID As Long, targetWait As Integer, actor As Long, edits As SilaJournalHeaderEdit, authorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean), branchAuthorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, Long, Boolean, Boolean), ByRef reasonCode As String) As Boolean
+    Private Shared Function ExecuteManualPostingCore(source As String, qaidID As Long, sheetID As Long, targetWait As Integer, actor As Long, edits As SilaJournalHeaderEdit, authorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean), branchAuthorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, Long, Boolean, Boolean), ByRef reasonCode As String) As Boolean
         reasonCode = ""
         If qaidID <= 0 OrElse sheetID <= 0 OrElse actor < 0 OrElse authorize Is Nothing Then reasonCode = "INVALID_QAID" : Return False
         If targetWait <> 0 AndAlso targetWait <> 1 Then reasonCode = "INVALID_POSTING_STATE" : Return False
@@ -355,7 +355,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
     ''' keeps line branches in step. It checks permissions both before and after the writes, and it
     ''' never commits; the caller does.
     ''' </summary>
-    Private Shared Function ExecuteManualPostingWithinCore(connection As SqlConnection, transaction As SqlTransaction, qaidID As Long, sheetID As Long, targetWait As Integer, actor As Long, edits As SilaJournalHeaderEdit, authorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean), branchAuthorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, Long, Boolean, Boolean), ByRef reasonCode As String) As Boolean
+    Private Shared Function ExecuteManualPostingWithinCore(connection As SqlConnection, transaction As SqlTransaction, qaidID As Long, sheetID As Long, targetWait As Integer, actor As Long, edits As SilaJournalHeaderEdit, authorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean), branchAuthorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, Long, Boolean, Boolean), ByRef reasonCode As String) As Boolean
         reasonCode = ""
         ' This core runs inside a transaction the caller owns, so it refuses to start unless that
         ' transaction is open, Serializable and bound to this same connection. Every
@@ -366,8 +366,8 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         If targetWait <> 0 AndAlso targetWait <> 1 Then reasonCode = "INVALID_POSTING_STATE" : Return False
 
         Dim beforeData As DataTable = ReadManualHeader(connection, transaction, qaidID)
-        Dim beforeRecord As SilaJournalCommandRecordContext = Nothing
-        If beforeData.Rows.Count <> 1 OrElse Not SilaJournalCommandRecordContext.TryCreate(beforeData.Rows(0), qaidID, sheetID, beforeRecord) Then reasonCode = "HEADER_NOT_FOUND" : Return False
+        Dim beforeRecord As VelratoJournalCommandRecordContext = Nothing
+        If beforeData.Rows.Count <> 1 OrElse Not VelratoJournalCommandRecordContext.TryCreate(beforeData.Rows(0), qaidID, sheetID, beforeRecord) Then reasonCode = "HEADER_NOT_FOUND" : Return False
         If beforeRecord.ReviewedState <> 0 Then reasonCode = "REVIEWED_DOCUMENT" : Return False
         ' A supplied edit snapshot must still match the locked header. Otherwise the edits were
         ' made against data that has since changed.
@@ -467,12 +467,12 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         End If
 
         Dim afterData As DataTable = ReadManualHeader(connection, transaction, qaidID)
-        Dim afterRecord As SilaJournalCommandRecordContext = Nothing
+        Dim afterRecord As VelratoJournalCommandRecordContext = Nothing
         ' The header is reread after the writes. It must keep its identity, be unreviewed and
         ' undeleted, carry the requested wait state, match the expected header apart from the
         ' intended edits, and name this actor as EditUser. If any of these fail, the command is
         ' treated as having raced another writer.
-        If afterData.Rows.Count <> 1 OrElse Not SilaJournalCommandRecordContext.TryCreate(afterData.Rows(0), qaidID, sheetID, afterRecord) OrElse Not beforeRecord.SameIdentity(afterRecord) OrElse afterRecord.ReviewedState <> 0 OrElse afterRecord.DeletedState <> 0 OrElse afterRecord.DocumentWait <> targetWait OrElse Not PostedHeaderMatches(connection, transaction, beforeData, afterData, edits) OrElse afterData.Rows(0).IsNull("EditUser") OrElse Convert.ToInt64(afterData.Rows(0)("EditUser")) <> actor Then reasonCode = "HEADER_CHANGED_DURING_COMMAND" : Return False
+        If afterData.Rows.Count <> 1 OrElse Not VelratoJournalCommandRecordContext.TryCreate(afterData.Rows(0), qaidID, sheetID, afterRecord) OrElse Not beforeRecord.SameIdentity(afterRecord) OrElse afterRecord.ReviewedState <> 0 OrElse afterRecord.DeletedState <> 0 OrElse afterRecord.DocumentWait <> targetWait OrElse Not PostedHeaderMatches(connection, transaction, beforeData, afterData, edits) OrElse afterData.Rows(0).IsNull("EditUser") OrElse Convert.ToInt64(afterData.Rows(0)("EditUser")) <> actor Then reasonCode = "HEADER_CHANGED_DURING_COMMAND" : Return False
         ' Authority is checked again against the state after the writes, because edits can change
         ' the owner or sheet that the permission context is built from. A check made only before
         ' the writes could pass on values that no longer apply.
@@ -513,7 +513,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         Return SilaJournalHeaderEdit.MatchesCommitted(expected, actual, edits)
     End Function
 
-    Private Shared Sub AddBranchParameters(command As SqlCommand, record As SilaJournalCommandRecordContext, branch As Long)
+    Private Shared Sub AddBranchParameters(command As SqlCommand, record As VelratoJournalCommandRecordContext, branch As Long)
         command.Parameters.Add("@qaid", SqlDbType.BigInt).Value = record.QaidID
         command.Parameters.Add("@sheet", SqlDbType.BigInt).Value = record.SheetID
         command.Parameters.Add("@document", SqlDbType.BigInt).Value = record.DocumentID
@@ -528,7 +528,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
     ''' line currently differs. It returns a reason code when the schema or the line identities rule
     ''' syncing out.
     ''' </summary>
-    Private Shared Function PlanBranchSync(connection As SqlConnection, transaction As SqlTransaction, record As SilaJournalCommandRecordContext, target As Long, ByRef sync As Boolean, ByRef differs As Boolean) As String
+    Private Shared Function PlanBranchSync(connection As SqlConnection, transaction As SqlTransaction, record As VelratoJournalCommandRecordContext, target As Long, ByRef sync As Boolean, ByRef differs As Boolean) As String
         sync = False : differs = False
         Using schema As New SqlCommand("SELECT CASE WHEN COL_LENGTH(N'dbo.TblQaid',N'BranchID') IS NULL THEN 0 ELSE 1 END", connection, transaction)
             ' Without a BranchID column on TblQaid there is nothing to sync. This is acceptable
@@ -570,7 +570,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
     ''' This applies only the header edits, with no state change, in the caller's transaction. No
     ''' edits, or edits that produce no assignment, count as success without any write.
     ''' </summary>
-    Friend Shared Function ApplyHeaderDeltaWithin(connection As SqlConnection, transaction As SqlTransaction, record As SilaJournalCommandRecordContext, edits As SilaJournalHeaderEdit) As Boolean
+    Friend Shared Function ApplyHeaderDeltaWithin(connection As SqlConnection, transaction As SqlTransaction, record As VelratoJournalCommandRecordContext, edits As SilaJournalHeaderEdit) As Boolean
         If edits Is Nothing OrElse Not edits.HasChanges Then Return True
         Using cm As New SqlCommand()
             cm.Connection = connection
@@ -610,7 +610,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
     ''' Nothing unless exactly one row exists and it can be turned into a record for the expected
     ''' sheet.
     ''' </summary>
-    Friend Shared Function ReadManual(connection As SqlConnection, transaction As SqlTransaction, qaidID As Long, expectedSheet As Long) As SilaJournalCommandRecordContext
+    Friend Shared Function ReadManual(connection As SqlConnection, transaction As SqlTransaction, qaidID As Long, expectedSheet As Long) As VelratoJournalCommandRecordContext
         Dim data As New DataTable()
         Using cm As New SqlCommand("SELECT q.QaidID,q.DocumentType,q.DocumentID,q.SaveUser,q.DocumentWait,q.Del,q.QaidDon,s.DocumentType AS __SilaJournalType FROM dbo.TblQaidNo q WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblSheet s WITH(HOLDLOCK) ON s.SheetID=q.DocumentType WHERE q.QaidID=@QaidID", connection, transaction)
             cm.Parameters.Add("@QaidID", SqlDbType.BigInt).Value = qaidID
@@ -618,8 +618,8 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
                 data.Load(r)
             End Using
         End Using
-        Dim record As SilaJournalCommandRecordContext = Nothing
-        If data.Rows.Count <> 1 OrElse Not SilaJournalCommandRecordContext.TryCreate(data.Rows(0), qaidID, expectedSheet, record) Then Return Nothing
+        Dim record As VelratoJournalCommandRecordContext = Nothing
+        If data.Rows.Count <> 1 OrElse Not VelratoJournalCommandRecordContext.TryCreate(data.Rows(0), qaidID, expectedSheet, record) Then Return Nothing
         Return record
     End Function
 
@@ -741,7 +741,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
             End Try
         End Function
 
-        Friend Function ValidateImportBoundary(connection As SqlConnection, transaction As SqlTransaction, sheet As Long, requestActor As Long, appendQaid As Long, appendDocument As Long, expected As SilaJournalCommandRecordContext, ByRef actual As SilaJournalCommandRecordContext) As String
+        Friend Function ValidateImportBoundary(connection As SqlConnection, transaction As SqlTransaction, sheet As Long, requestActor As Long, appendQaid As Long, appendDocument As Long, expected As VelratoJournalCommandRecordContext, ByRef actual As VelratoJournalCommandRecordContext) As String
             actual = Nothing
             ' The import must be requested by the same actor that was captured.
             If requestActor <> Actor Then Return "AUTHORITY_NOT_AVAILABLE"
@@ -751,14 +751,14 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         Public Function AllowsNewManual(connection As SqlConnection, transaction As SqlTransaction, sheet As Long, owner As Long) As Boolean
             ' New manual entries may only be created for the actor's own account.
             If owner <> Actor Then Return False
-            Return AllowsContext(connection, transaction, New SilaPermissionContext() With {
+            Return AllowsContext(connection, transaction, New VelratoPermissionContext() With {
                 .ResourceKey = "accounting.journal",
                 .OwnerUserNo = owner,
                 .SheetID = sheet},
                 "Create", "")
         End Function
 
-        Friend Function AllowsCopyLine(connection As SqlConnection, transaction As SqlTransaction, sheet As Long, owner As Long, line As SilaQaidLineDraft) As Boolean
+        Friend Function AllowsCopyLine(connection As SqlConnection, transaction As SqlTransaction, sheet As Long, owner As Long, line As VelratoQaidLineDraft) As Boolean
             ' Copying a line needs create rights first. The line's account must then be visible
             ' under the user's tree-selection predicate.
             If line Is Nothing OrElse line.TreeID <= 0 OrElse Not AllowsNewManual(connection, transaction, sheet, owner) Then Return False
@@ -779,7 +779,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
             End Try
         End Function
 
-        Friend Function AllowsNewStoredManual(connection As SqlConnection, transaction As SqlTransaction, record As SilaJournalCommandRecordContext, action As String) As Boolean
+        Friend Function AllowsNewStoredManual(connection As SqlConnection, transaction As SqlTransaction, record As VelratoJournalCommandRecordContext, action As String) As Boolean
             ' Only "Create" is accepted, and only when the session branch is still the captured
             ' one and the general permission check passes.
             If action <> "Create" OrElse BranchAtCapture <> CLng(OBJ.ToDec(CurrentBranchID, Nothing)) OrElse Not Allows(connection, transaction, record, action) Then Return False
@@ -829,7 +829,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         ''' identity or the database's source binding differ from the captured values. All
         ''' comparisons are ordinal.
         ''' </summary>
-        Private Function AllowsContext(connection As SqlConnection, transaction As SqlTransaction, context As SilaPermissionContext, action As String, Optional receiptViewKey As String = "") As Boolean
+        Private Function AllowsContext(connection As SqlConnection, transaction As SqlTransaction, context As VelratoPermissionContext, action As String, Optional receiptViewKey As String = "") As Boolean
             If context Is Nothing OrElse OBJ Is Nothing OrElse OBJ.SQLconn Is Nothing OrElse Actor <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse Not String.Equals(Source, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal) OrElse Not String.Equals(PermissionIdentity, SilaWorkspaceAuthorizationService.CurrentPermissionIdentity(), StringComparison.Ordinal) OrElse Not String.Equals(SourceBinding, SilaPermissionPriorPolicyStore.ReadSourceBinding(connection, transaction), StringComparison.Ordinal) Then Return False
             ' Without a receipt key the permission key is built from the action. For example,
             ' "Delete" becomes "accounting.journal.delete".
@@ -852,7 +852,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
             Dim document As Long = Convert.ToInt64(row("EsalID"))
             ' The resource key is the view key without its last segment. For example, "a.b.view"
             ' gives "a.b".
-            If row.IsNull("SaveUser") OrElse Not AllowsContext(connection, transaction, New SilaPermissionContext() With {.ResourceKey = viewKey.Substring(0, viewKey.LastIndexOf("."c)), .OwnerUserNo = Convert.ToInt64(row("SaveUser")), .SheetID = sheet}, "View", viewKey) Then Return False
+            If row.IsNull("SaveUser") OrElse Not AllowsContext(connection, transaction, New VelratoPermissionContext() With {.ResourceKey = viewKey.Substring(0, viewKey.LastIndexOf("."c)), .OwnerUserNo = Convert.ToInt64(row("SaveUser")), .SheetID = sheet}, "View", viewKey) Then Return False
             Dim branch As String = SilaBranchScope.ReportFilter("e.BranchID", "")
             ' Exactly one undeleted receipt must link this document to the entry within the user's
             ' branch filter.
@@ -879,7 +879,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         ''' store and branch.
         ''' </summary>
         Private Function AllowsInvoiceJournalCopySource(connection As SqlConnection, transaction As SqlTransaction, source As DataTable, header As DataTable, baseType As Long) As Boolean
-            Dim viewKey As String = InvoiceJournalCopyViewKey(baseType), definition As SilaPermissionDefinition = SilaPermissionCatalog.Find(viewKey)
+            Dim viewKey As String = InvoiceJournalCopyViewKey(baseType), definition As VelratoPermissionDefinition = SilaPermissionCatalog.Find(viewKey)
             If definition Is Nothing OrElse source.Rows.Count <> 1 OrElse header.Rows.Count <> 1 Then Return False
 
             Dim row As DataRow = source.Rows(0)
@@ -889,7 +889,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
             Dim sheet As Long = Convert.ToInt64(row("DocumentType"))
             Dim document As Long = Convert.ToInt64(row("FatoraID"))
             Dim store As Long = If(row.Table.Columns.Contains("StoreID") AndAlso Not row.IsNull("StoreID"), Convert.ToInt64(row("StoreID")), 0)
-            Dim core As New SilaPermissionContext() With {
+            Dim core As New VelratoPermissionContext() With {
                 .ResourceKey = definition.ResourceKey,
                 .OwnerUserNo = owner,
                 .SheetID = sheet,
@@ -933,7 +933,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
                     adapter.Fill(lines)
                     For Each line As DataRow In lines.Rows
                         If line.IsNull("StoreID") Then Return False
-                        Dim lineContext As New SilaPermissionContext() With {
+                        Dim lineContext As New VelratoPermissionContext() With {
                             .ResourceKey = definition.ResourceKey,
                             .OwnerUserNo = owner,
                             .SheetID = sheet,
@@ -952,19 +952,19 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         Friend Function AllowsNewCashSettlement(connection As SqlConnection, transaction As SqlTransaction, sheet As Long, owner As Long, card As Boolean) As Boolean
             If owner <> Actor OrElse BranchAtCapture <> CLng(OBJ.ToDec(CurrentBranchID, Nothing)) Then Return False
             Dim key As String = If(card, "receipts.cardsettlement", "receipts.cashsettlement")
-            Return AllowsContext(connection, transaction, New SilaPermissionContext() With {
+            Return AllowsContext(connection, transaction, New VelratoPermissionContext() With {
                 .ResourceKey = key,
                 .OwnerUserNo = owner,
                 .SheetID = sheet},
                 "Create", key & ".create")
         End Function
 
-        Friend Function AllowsCashSettlement(connection As SqlConnection, transaction As SqlTransaction, record As SilaJournalCommandRecordContext, action As String, card As Boolean) As Boolean
+        Friend Function AllowsCashSettlement(connection As SqlConnection, transaction As SqlTransaction, record As VelratoJournalCommandRecordContext, action As String, card As Boolean) As Boolean
             ' Existing settlements are checked only for their own owner and while the session
             ' branch is unchanged.
             If record Is Nothing OrElse record.OwnerUserNo <> Actor OrElse BranchAtCapture <> CLng(OBJ.ToDec(CurrentBranchID, Nothing)) Then Return False
             Dim key As String = If(card, "receipts.cardsettlement", "receipts.cashsettlement")
-            If Not AllowsContext(connection, transaction, New SilaPermissionContext() With {
+            If Not AllowsContext(connection, transaction, New VelratoPermissionContext() With {
                 .ResourceKey = key,
                 .OwnerUserNo = record.OwnerUserNo,
                 .SheetID = record.SheetID},
@@ -999,7 +999,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         ''' pass directly, the cash account follows the user's cash-box condition, and other
         ''' accounts follow the tree predicate.
         ''' </summary>
-        Friend Function AllowsCashSettlementLine(connection As SqlConnection, transaction As SqlTransaction, sheet As Long, card As Boolean, line As SilaQaidLineDraft, cash As Long, income As Long) As Boolean
+        Friend Function AllowsCashSettlementLine(connection As SqlConnection, transaction As SqlTransaction, sheet As Long, card As Boolean, line As VelratoQaidLineDraft, cash As Long, income As Long) As Boolean
             If line Is Nothing OrElse line.TreeID <= 0 OrElse Not AllowsNewCashSettlement(connection, transaction, sheet, Actor, card) Then Return False
             Try
                 Dim where As String
@@ -1172,11 +1172,11 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
                ((Not definition.Rows(0).IsNull("Del") AndAlso Convert.ToInt64(definition.Rows(0)("Del")) = 1) OrElse
                 (Not definition.Rows(0).IsNull("StopFatoraHaraka") AndAlso Convert.ToInt64(definition.Rows(0)("StopFatoraHaraka")) = 1) OrElse
                 Not AllowsCorrectionBranch(connection, transaction, header, True, definition.Rows(0))) Then Return False
-            Dim source As New SilaPermissionContext() With {.ResourceKey = "workorders.production",
+            Dim source As New VelratoPermissionContext() With {.ResourceKey = "workorders.production",
                 .OwnerUserNo = Convert.ToInt64(header("SaveUser")),
                 .SheetID = sheet, .StoreID = Convert.ToInt64(header("StoreID"))}
             ' The revision is created in the actor's name with the source's store.
-            Dim target As New SilaPermissionContext() With {.ResourceKey = "workorders.production",
+            Dim target As New VelratoPermissionContext() With {.ResourceKey = "workorders.production",
                 .OwnerUserNo = Actor, .SheetID = sheet, .StoreID = source.StoreID}
             If Not AllowsRevisionContexts(connection, transaction, source, target, creating) Then Return False
             For Each row As DataRow In stock.Rows
@@ -1189,7 +1189,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         End Function
 
         Private Function AllowsRevisionContexts(connection As SqlConnection, transaction As SqlTransaction,
-                                                source As SilaPermissionContext, target As SilaPermissionContext,
+                                                source As VelratoPermissionContext, target As VelratoPermissionContext,
                                                 creating As Boolean) As Boolean
             If Not AllowsContext(connection, transaction, source, "View", SilaPermissionCatalog.DocumentPermissionKey(14, "View")) Then Return False
             ' Without creation only view is needed. Creation also needs edit on the source and
@@ -1219,10 +1219,10 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
 
             Dim baseType As Long = Convert.ToInt64(sheet.Rows(0)(0))
             Dim viewKey As String = If(baseType = 7, "inventory.count.view", If(baseType = 24, "inventory.countmemo.view", SilaPermissionCatalog.DocumentPermissionKey(baseType, "View")))
-            Dim definition As SilaPermissionDefinition = SilaPermissionCatalog.Find(viewKey)
+            Dim definition As VelratoPermissionDefinition = SilaPermissionCatalog.Find(viewKey)
             If definition Is Nothing Then Return False
 
-            Dim context As New SilaPermissionContext() With {
+            Dim context As New VelratoPermissionContext() With {
                 .ResourceKey = definition.ResourceKey,
                 .OwnerUserNo = Convert.ToInt64(header("SaveUser")),
                 .SheetID = Convert.ToInt64(header("DocumentType")),
@@ -1244,7 +1244,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
             Dim targetType As Long = Convert.ToInt64(targetBook("DocumentType"))
             Dim targetSheet As Long = Convert.ToInt64(targetBook("SheetID"))
             If Not New Long() {10, 15, 16}.Contains(targetType) OrElse sourceHeader.IsNull("SaveUser") Then Return False
-            Dim source As New SilaPermissionContext() With {.ResourceKey = "workorders.production",
+            Dim source As New VelratoPermissionContext() With {.ResourceKey = "workorders.production",
                 .OwnerUserNo = Convert.ToInt64(sourceHeader("SaveUser")),
                 .SheetID = Convert.ToInt64(sourceHeader("DocumentType")),
                 .StoreID = Convert.ToInt64(sourceHeader("StoreID"))}
@@ -1266,9 +1266,9 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
             ' The target needs View at the "Known" stage and Create afterwards, plus Approve after
             ' the "Known" stage.
             Dim targetKey As String = SilaPermissionCatalog.DocumentPermissionKey(targetType, If(stage = "Known", "View", "Create"))
-            Dim targetPermission As SilaPermissionDefinition = SilaPermissionCatalog.Find(targetKey)
+            Dim targetPermission As VelratoPermissionDefinition = SilaPermissionCatalog.Find(targetKey)
             If targetPermission Is Nothing Then Return False
-            Dim target As New SilaPermissionContext() With {.ResourceKey = targetPermission.ResourceKey,
+            Dim target As New VelratoPermissionContext() With {.ResourceKey = targetPermission.ResourceKey,
                 .OwnerUserNo = Actor, .SheetID = targetSheet,
                 .StoreID = CLng(If(sourceHeader.Table.Columns.Contains("StoreID") AndAlso Not sourceHeader.IsNull("StoreID"), sourceHeader("StoreID"), CObj(0L)))}
             If Not AllowsContext(connection, transaction, target, "View", targetKey) OrElse
@@ -1304,9 +1304,9 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
                                     ' here. Any type whose key finds no definition fails the
                                     ' check.
                                     Dim key As String = If(baseType = 7, "inventory.count.view", If(baseType = 24, "inventory.countmemo.view", If(baseType = 1 OrElse baseType = 3 OrElse baseType = 14, SilaPermissionCatalog.DocumentPermissionKey(baseType, "View"), "")))
-                                    Dim sourcePermission As SilaPermissionDefinition = SilaPermissionCatalog.Find(key)
+                                    Dim sourcePermission As VelratoPermissionDefinition = SilaPermissionCatalog.Find(key)
                                     If sourcePermission Is Nothing Then Return False
-                                    Dim sourceContext As New SilaPermissionContext() With {
+                                    Dim sourceContext As New VelratoPermissionContext() With {
                                         .ResourceKey = sourcePermission.ResourceKey,
                                         .OwnerUserNo = Convert.ToInt64(found.Rows(0)("SaveUser")),
                                         .SheetID = Convert.ToInt64(row("DocumentType")),
@@ -1340,7 +1340,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         ''' This checks that the header's current branch and the requested branch are both in the
         ''' actor's scope. Changing branch also needs the change right and an active target branch.
         ''' </summary>
-        Friend Function AllowsBranch(connection As SqlConnection, transaction As SqlTransaction, record As SilaJournalCommandRecordContext, target As Long, changing As Boolean) As Boolean
+        Friend Function AllowsBranch(connection As SqlConnection, transaction As SqlTransaction, record As VelratoJournalCommandRecordContext, target As Long, changing As Boolean) As Boolean
             If record Is Nothing OrElse target < 0 Then Return False
             ' With branch sessions off, only a non-changing request is allowed.
             If Not SilaBranchSession.Active() Then Return Not changing
@@ -1409,7 +1409,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
             Dim action As String = If(wait = 1, "EditDraft", "EditApproved")
             Dim key As String = SilaPermissionCatalog.DocumentPermissionKey(formType, action)
             Dim viewKey As String = SilaPermissionCatalog.DocumentPermissionKey(formType, "View")
-            Dim definition As SilaPermissionDefinition = SilaPermissionCatalog.Find(key)
+            Dim definition As VelratoPermissionDefinition = SilaPermissionCatalog.Find(key)
             If definition Is Nothing OrElse SilaPermissionCatalog.Find(viewKey) Is Nothing Then Return False
             ' The scoped check runs first. The fallbacks below apply only to drafts with
             ' allowEmptyDraft.
@@ -1431,10 +1431,10 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         ''' This checks the header, then each distinct line branch and store once. Each line must
         ''' belong to the same invoice and sheet.
         ''' </summary>
-        Private Function ScopedInvoiceEditAllowed(connection As SqlConnection, transaction As SqlTransaction, header As DataRow, lines As DataTable, definition As SilaPermissionDefinition, key As String, viewKey As String, action As String) As Boolean
+        Private Function ScopedInvoiceEditAllowed(connection As SqlConnection, transaction As SqlTransaction, header As DataRow, lines As DataTable, definition As VelratoPermissionDefinition, key As String, viewKey As String, action As String) As Boolean
             Dim owner As Long = Convert.ToInt64(header("SaveUser")), sheet As Long = Convert.ToInt64(header("DocumentType"))
             Dim currentStore As Long = If(header.Table.Columns.Contains("StoreID") AndAlso Not header.IsNull("StoreID"), Convert.ToInt64(header("StoreID")), 0)
-            Dim core As New SilaPermissionContext() With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = owner, .SheetID = sheet, .StoreID = currentStore}
+            Dim core As New VelratoPermissionContext() With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = owner, .SheetID = sheet, .StoreID = currentStore}
             Dim branchMemo As New CorrectionBranchMemo()
             If Not AllowsCorrectionBranch(connection, transaction, header, False, Nothing, branchMemo) OrElse
                Not AllowsContext(connection, transaction, core, "View", viewKey) OrElse Not AllowsContext(connection, transaction, core, action, key) Then Return False
@@ -1458,7 +1458,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
                 If Not branchOk Then Return False
                 Dim storeOk As Boolean
                 If Not storeAccess.TryGetValue(store, storeOk) Then
-                    Dim storeContext As New SilaPermissionContext() With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = owner, .SheetID = sheet, .StoreID = store}
+                    Dim storeContext As New VelratoPermissionContext() With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = owner, .SheetID = sheet, .StoreID = store}
                     storeOk = AllowsContext(connection, transaction, storeContext, "View", viewKey) AndAlso AllowsContext(connection, transaction, storeContext, action, key)
                     storeAccess(store) = storeOk
                 End If
@@ -1481,17 +1481,17 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
                header.IsNull("DocumentWait") OrElse Convert.ToInt32(header("DocumentWait")) <> 0 Then Return False
             Dim action As String = "Cancel", key As String = SilaPermissionCatalog.DocumentPermissionKey(formType, action)
             Dim viewKey As String = SilaPermissionCatalog.DocumentPermissionKey(formType, "View")
-            Dim definition As SilaPermissionDefinition = SilaPermissionCatalog.Find(key)
+            Dim definition As VelratoPermissionDefinition = SilaPermissionCatalog.Find(key)
             If definition Is Nothing OrElse SilaPermissionCatalog.Find(viewKey) Is Nothing Then Return False
             Dim owner As Long = Convert.ToInt64(header("SaveUser")), sheet As Long = Convert.ToInt64(header("DocumentType"))
             Dim currentStore As Long = If(header.Table.Columns.Contains("StoreID") AndAlso Not header.IsNull("StoreID"), Convert.ToInt64(header("StoreID")), 0)
-            Dim core As New SilaPermissionContext() With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = owner, .SheetID = sheet, .StoreID = currentStore}
+            Dim core As New VelratoPermissionContext() With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = owner, .SheetID = sheet, .StoreID = currentStore}
             If Not AllowsCorrectionBranch(connection, transaction, header, False, Nothing) OrElse Not AllowsContext(connection, transaction, core, "View", viewKey) OrElse Not AllowsContext(connection, transaction, core, action, key) Then Return False
             For Each line As DataRow In lines.Rows
                 If line.IsNull("StoreID") OrElse line.IsNull("FatoraID") OrElse line.IsNull("DocumentType") OrElse
                    Convert.ToInt64(line("FatoraID")) <> Convert.ToInt64(header("FatoraID")) OrElse
                    Convert.ToInt64(line("DocumentType")) <> sheet Then Return False
-                Dim lineCore As New SilaPermissionContext() With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = owner, .SheetID = sheet, .StoreID = Convert.ToInt64(line("StoreID"))}
+                Dim lineCore As New VelratoPermissionContext() With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = owner, .SheetID = sheet, .StoreID = Convert.ToInt64(line("StoreID"))}
                 If Not AllowsCorrectionBranch(connection, transaction, line, False, Nothing) OrElse Not AllowsContext(connection, transaction, lineCore, "View", viewKey) OrElse Not AllowsContext(connection, transaction, lineCore, action, key) Then Return False
             Next
             Return True
@@ -1511,11 +1511,11 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
                header.IsNull("DocumentWait") OrElse Convert.ToInt32(header("DocumentWait")) <> 1 Then Return False
             Dim action As String = "Approve", key As String = SilaPermissionCatalog.DocumentPermissionKey(formType, action)
             Dim viewKey As String = SilaPermissionCatalog.DocumentPermissionKey(formType, "View")
-            Dim definition As SilaPermissionDefinition = SilaPermissionCatalog.Find(key)
+            Dim definition As VelratoPermissionDefinition = SilaPermissionCatalog.Find(key)
             If definition Is Nothing OrElse SilaPermissionCatalog.Find(viewKey) Is Nothing Then Return False
             Dim owner As Long = Convert.ToInt64(header("SaveUser")), sheet As Long = Convert.ToInt64(header("DocumentType"))
             Dim currentStore As Long = If(header.Table.Columns.Contains("StoreID") AndAlso Not header.IsNull("StoreID"), Convert.ToInt64(header("StoreID")), 0)
-            Dim core As New SilaPermissionContext() With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = owner, .SheetID = sheet, .StoreID = currentStore}
+            Dim core As New VelratoPermissionContext() With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = owner, .SheetID = sheet, .StoreID = currentStore}
             Dim branchMemo As New CorrectionBranchMemo()
             If Not AllowsCorrectionBranch(connection, transaction, header, False, Nothing, branchMemo) OrElse Not AllowsContext(connection, transaction, core, "View", viewKey) OrElse Not AllowsContext(connection, transaction, core, action, key) Then Return False
             Dim branchAccess As New Dictionary(Of Long, Boolean)(), storeAccess As New Dictionary(Of Long, Boolean)()
@@ -1534,7 +1534,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
                 If Not branchOk Then Return False
                 Dim storeOk As Boolean
                 If Not storeAccess.TryGetValue(store, storeOk) Then
-                    Dim storeContext As New SilaPermissionContext() With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = owner, .SheetID = sheet, .StoreID = store}
+                    Dim storeContext As New VelratoPermissionContext() With {.ResourceKey = definition.ResourceKey, .OwnerUserNo = owner, .SheetID = sheet, .StoreID = store}
                     storeOk = AllowsContext(connection, transaction, storeContext, "View", viewKey) AndAlso AllowsContext(connection, transaction, storeContext, action, key)
                     storeAccess(store) = storeOk
                 End If
@@ -1547,7 +1547,7 @@ Friend NotInheritable Class SilaQaidDocumentCommandService
         ''' This is the general journal check: permission on the record's context and, when branch
         ''' sessions are on, the stored header branch's scope.
         ''' </summary>
-        Public Function Allows(connection As SqlConnection, transaction As SqlTransaction, record As SilaJournalCommandRecordContext, action As String) As Boolean
+        Public Function Allows(connection As SqlConnection, transaction As SqlTransaction, record As VelratoJournalCommandRecordContext, action As String) As Boolean
             If record Is Nothing OrElse Not AllowsContext(connection, transaction, record.PermissionContext(), action, "") Then Return False
             If Not SilaBranchSession.Active() Then Return True
 

@@ -127,8 +127,8 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
     Private Shared Function ExecuteReceiptCopyWithin(sourceQaid As Long, sourceSheet As Long, sourceDocument As Long,
                                                     request As SilaQaidFirstLineCommitRequest, connection As SqlClient.SqlConnection, transaction As SqlClient.SqlTransaction,
                                                     createAuthorize As Func(Of SqlClient.SqlConnection, SqlClient.SqlTransaction, Long, Long, Boolean),
-                                                    storedAuthorize As Func(Of SqlClient.SqlConnection, SqlClient.SqlTransaction, SilaJournalCommandRecordContext, String, Boolean),
-                                                    lineAuthorize As Func(Of SilaQaidLineDraft, Boolean),
+                                                    storedAuthorize As Func(Of SqlClient.SqlConnection, SqlClient.SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean),
+                                                    lineAuthorize As Func(Of VelratoQaidLineDraft, Boolean),
                                                     viewAuthorize As Func(Of DataTable, DataTable, Boolean)) As SilaQaidBatchCommitResult
         ' The caller must pass positive ids, no reserved document, and a serializable transaction
         ' opened on this same connection. Anything else fails as COPY_SOURCE before any read.
@@ -163,7 +163,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         End If
         Dim lineTable = ReadBatchRows(connection, transaction, sourceQaid, 0)
         Dim columns = NativeCopyColumns(connection, transaction)
-        Dim drafts As New List(Of SilaQaidLineDraft)
+        Dim drafts As New List(Of VelratoQaidLineDraft)
         Dim nativeRows As New List(Of Dictionary(Of String, Object))
         For Each row As DataRow In lineTable.Rows
             Dim draft = SilaQaidLineSqlWriter.FromLoadedRow(row)

@@ -15,7 +15,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
     ''' This returns Nothing when any input rule fails. Otherwise the lines are the first line, then
     ''' income, then an optional commission line, then an optional variance pair.
     ''' </summary>
-    Friend Shared Function BuildCashSettlementLines(proposal As SilaCashSettlementProposal) As List(Of SilaQaidLineDraft)
+    Friend Shared Function BuildCashSettlementLines(proposal As SilaCashSettlementProposal) As List(Of VelratoQaidLineDraft)
         If proposal Is Nothing OrElse proposal.First Is Nothing OrElse proposal.Sources Is Nothing Then Return Nothing
         ' Settings and Program must each hold exactly one row, because only row 0 is read.
         If Not proposal.Sources.Tables.Contains("Settings") OrElse proposal.Sources.Tables("Settings").Rows.Count <> 1 Then Return Nothing
@@ -50,7 +50,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         ' set. For example, 2.5 percent of a rate of 400 gives 10.
         If feePercent <> 0R AndAlso fee <> 0 Then commission = CDec(OBJ.ToDec(CDec(OBJ.ToDec(feePercent, Nothing)) / 100D * rate, "n3"))
 
-        Dim lines As New List(Of SilaQaidLineDraft) From {proposal.First.CloneForSqlWrite()}
+        Dim lines As New List(Of VelratoQaidLineDraft) From {proposal.First.CloneForSqlWrite()}
         Dim add As Action(Of Long, Decimal, Decimal, String) = Sub(v As Long, m As Decimal, d As Decimal, note As String)
                                                                    ' Each added line is cloned from the first line and
                                                                    ' shares its other fields. ma and da are the
@@ -192,8 +192,8 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
                                                         connection As SqlConnection,
                                                         transaction As SqlTransaction,
                                                         create As Func(Of SqlConnection, SqlTransaction, Long, Long, Boolean),
-                                                        stored As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean),
-                                                        lineAllowed As Func(Of SilaQaidLineDraft, Boolean),
+                                                        stored As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean),
+                                                        lineAllowed As Func(Of VelratoQaidLineDraft, Boolean),
                                                         sourceAllowed As Func(Of DataTable, Boolean),
                                                         post As Func(Of SilaQaidBatchCommitResult, String)) As SilaQaidBatchCommitResult
         ' The transaction must be serializable and belong to this connection. ReservedDocumentID 0
@@ -214,7 +214,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
             If Not proposal.Sources.Tables.Contains(table.TableName) OrElse Not SameCashSettlementSources(table.TableName, table, proposal.Sources.Tables(table.TableName), proposal.CashAccount, proposal.IncomeAccount, variance, fee) Then Return SilaQaidBatchCommitResult.Failure(-1, "CASH_SETTLEMENT_STALE", "", "")
         Next
         If Not sourceAllowed(current.Tables("Ledger")) Then Return SilaQaidBatchCommitResult.Failure(-1, "CASH_SETTLEMENT_SOURCE_SCOPE", "", "")
-        Dim expected = BuildCashSettlementLines(proposal), lines As New List(Of SilaQaidLineDraft), values As New List(Of Dictionary(Of String, Object))
+        Dim expected = BuildCashSettlementLines(proposal), lines As New List(Of VelratoQaidLineDraft), values As New List(Of Dictionary(Of String, Object))
         ' Equal counts let proposal lines and rebuilt lines be paired by index.
         If expected Is Nothing OrElse expected.Count <> proposal.Lines.Count Then Return SilaQaidBatchCommitResult.Failure(-1, "CASH_SETTLEMENT_PROPOSAL", "", "")
         For row = 0 To expected.Count - 1
@@ -253,7 +253,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         Return committed
     End Function
 
-    Private Shared Function SameCashSettlementLine(left As SilaQaidLineDraft, right As SilaQaidLineDraft) As Boolean
+    Private Shared Function SameCashSettlementLine(left As VelratoQaidLineDraft, right As VelratoQaidLineDraft) As Boolean
         If left Is Nothing OrElse right Is Nothing Then Return False
         Return StructuralComparisons.StructuralEqualityComparer.Equals(New Object() {left.IDNumber, left.QaidID, left.DocumentType, left.DocumentID, left.TreeID, left.TreeCostID, left.ProjectID, left.ProjectItemID, left.GarmetraAmalID, left.GarmetraAmalHarakaType, left.Currma, left.Currda, left.ma, left.da, left.DocumentWait, left.Note, left.CurrID, left.CurrSarf, left.Del}, New Object() {right.IDNumber, right.QaidID, right.DocumentType, right.DocumentID, right.TreeID, right.TreeCostID, right.ProjectID, right.ProjectItemID, right.GarmetraAmalID, right.GarmetraAmalHarakaType, right.Currma, right.Currda, right.ma, right.da, right.DocumentWait, right.Note, right.CurrID, right.CurrSarf, right.Del})
     End Function

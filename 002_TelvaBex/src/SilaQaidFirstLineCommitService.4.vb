@@ -578,7 +578,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         ByVal transaction As SqlTransaction,
         ByVal qaid As Long,
         ByVal sheet As Long,
-        ByVal authorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean)) As Boolean
+        ByVal authorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean)) As Boolean
 
         ' With no authorize delegate, there is no create check.
         If authorize Is Nothing Then Return True

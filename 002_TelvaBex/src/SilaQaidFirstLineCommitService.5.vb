@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 
 Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
 
-    Friend Function SettleCurrencyDraft(ByVal request As SilaQaidFirstLineCommitRequest, ByVal first As SilaQaidLineDraft, ByVal offset As SilaQaidLineDraft, ByVal expectedForeign As Decimal, ByVal expectedBase As Decimal, ByVal targetBase As Decimal, ByVal baseCurrency As Long) As SilaQaidBatchCommitResult
+    Friend Function SettleCurrencyDraft(ByVal request As SilaQaidFirstLineCommitRequest, ByVal first As VelratoQaidLineDraft, ByVal offset As VelratoQaidLineDraft, ByVal expectedForeign As Decimal, ByVal expectedBase As Decimal, ByVal targetBase As Decimal, ByVal baseCurrency As Long) As SilaQaidBatchCommitResult
         If request Is Nothing OrElse first Is Nothing OrElse offset Is Nothing Then Return SilaQaidBatchCommitResult.Failure(-1, "SETTLEMENT_CONTEXT", "", "")
         Dim authority = SilaQaidDocumentCommandService.CurrentAuthority.TryCapture()
         ' The captured actor must be the user the request is saved under. Otherwise the entry
@@ -47,7 +47,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         End Try
     End Function
 
-    Private Shared Function ExecuteCurrencySettlementWithin(ByVal request As SilaQaidFirstLineCommitRequest, ByVal first As SilaQaidLineDraft, ByVal offset As SilaQaidLineDraft, ByVal expectedForeign As Decimal, ByVal expectedBase As Decimal, ByVal targetBase As Decimal, ByVal baseCurrency As Long, ByVal connection As SqlConnection, ByVal transaction As SqlTransaction, ByVal createAuthorize As Func(Of SqlConnection, SqlTransaction, Long, Long, Boolean), ByVal storedAuthorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean), ByVal lineAuthorize As Func(Of SilaQaidLineDraft, Boolean), ByVal sourceAuthorize As Func(Of DataTable, Long, Boolean)) As SilaQaidBatchCommitResult
+    Private Shared Function ExecuteCurrencySettlementWithin(ByVal request As SilaQaidFirstLineCommitRequest, ByVal first As VelratoQaidLineDraft, ByVal offset As VelratoQaidLineDraft, ByVal expectedForeign As Decimal, ByVal expectedBase As Decimal, ByVal targetBase As Decimal, ByVal baseCurrency As Long, ByVal connection As SqlConnection, ByVal transaction As SqlTransaction, ByVal createAuthorize As Func(Of SqlConnection, SqlTransaction, Long, Long, Boolean), ByVal storedAuthorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean), ByVal lineAuthorize As Func(Of VelratoQaidLineDraft, Boolean), ByVal sourceAuthorize As Func(Of DataTable, Long, Boolean)) As SilaQaidBatchCommitResult
         ' The account must be in a foreign currency, not the base one. Both lines must be new,
         ' with zero IDNumber and QaidID, and must not need reconciliation. The transaction must be
         ' serializable and on this same connection, or the locks taken below would not hold until
@@ -90,7 +90,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         ' Exact equality with the figures the caller showed. Any posting since then makes the
         ' settlement amount wrong.
         If foreign <> expectedForeign OrElse base <> expectedBase Then Return SilaQaidBatchCommitResult.Failure(-1, "SETTLEMENT_BALANCES_CHANGED", "", "")
-        Dim lines As New List(Of SilaQaidLineDraft) From {first, offset}
+        Dim lines As New List(Of VelratoQaidLineDraft) From {first, offset}
         For Each item In lines
             Dim validation = ValidateRevaluationLine(item, request.ValidationContext, baseCurrency)
             If validation.State <> SilaQaidLineValidationState.Valid Then Return SilaQaidBatchCommitResult.Failure(-1, validation.ErrorCode, validation.ErrorMessage, validation.FocusField)
@@ -176,7 +176,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         End Try
     End Function
 
-    Private Shared Function ExecuteRevaluationWithin(ByVal request As SilaQaidFirstLineCommitRequest, ByVal expectedBalances As DataTable, ByVal rates As IDictionary(Of Long, Decimal), ByVal baseCurrency As Long, ByVal lossAccount As Long, ByVal profitAccount As Long, ByVal costCurrency As Long, ByVal connection As SqlConnection, ByVal transaction As SqlTransaction, ByVal createAuthorize As Func(Of SqlConnection, SqlTransaction, Long, Long, Boolean), ByVal storedAuthorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean), ByVal lineAuthorize As Func(Of SilaQaidLineDraft, Boolean), ByVal sourceAuthorize As Func(Of DataTable, Long, Boolean), ByVal post As Func(Of SilaQaidBatchCommitResult, String), ByVal finalAuthorize As Func(Of SilaJournalCommandRecordContext, Boolean)) As SilaQaidBatchCommitResult
+    Private Shared Function ExecuteRevaluationWithin(ByVal request As SilaQaidFirstLineCommitRequest, ByVal expectedBalances As DataTable, ByVal rates As IDictionary(Of Long, Decimal), ByVal baseCurrency As Long, ByVal lossAccount As Long, ByVal profitAccount As Long, ByVal costCurrency As Long, ByVal connection As SqlConnection, ByVal transaction As SqlTransaction, ByVal createAuthorize As Func(Of SqlConnection, SqlTransaction, Long, Long, Boolean), ByVal storedAuthorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean), ByVal lineAuthorize As Func(Of VelratoQaidLineDraft, Boolean), ByVal sourceAuthorize As Func(Of DataTable, Long, Boolean), ByVal post As Func(Of SilaQaidBatchCommitResult, String), ByVal finalAuthorize As Func(Of VelratoJournalCommandRecordContext, Boolean)) As SilaQaidBatchCommitResult
         ' Rates must not be empty. The loss and profit accounts must be positive. A zero cost
         ' currency is accepted, but a negative one is not.
         If request Is Nothing OrElse request.Line Is Nothing OrElse expectedBalances Is Nothing OrElse rates Is Nothing OrElse rates.Count = 0 OrElse baseCurrency <= 0 OrElse lossAccount <= 0 OrElse profitAccount <= 0 OrElse costCurrency < 0 OrElse request.ReservedDocumentID <> 0 OrElse lineAuthorize Is Nothing OrElse sourceAuthorize Is Nothing OrElse post Is Nothing OrElse finalAuthorize Is Nothing OrElse connection Is Nothing OrElse transaction Is Nothing OrElse transaction.Connection IsNot connection OrElse transaction.IsolationLevel <> IsolationLevel.Serializable Then Return SilaQaidBatchCommitResult.Failure(-1, "REVALUATION_CONTEXT", "", "")

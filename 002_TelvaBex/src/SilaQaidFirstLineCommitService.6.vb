@@ -71,8 +71,8 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
             rates As IDictionary(Of Long, Decimal),
             baseCurrency As Long,
             lossAccount As Long,
-            profitAccount As Long) As List(Of SilaQaidLineDraft)
-        Dim result As New List(Of SilaQaidLineDraft)()
+            profitAccount As Long) As List(Of VelratoQaidLineDraft)
+        Dim result As New List(Of VelratoQaidLineDraft)()
         For Each row As DataRow In balances.Rows
             Dim currency As Long = Convert.ToInt64(row("CurrID"))
             Dim rate As Decimal
@@ -92,7 +92,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
             Dim note = "قيد تسوية تقييم أرصدة العملات الأجنبية"
             ' Currma and Currda are zero, so only the base amount of the account moves and its
             ' foreign balance stays the same.
-            result.Add(New SilaQaidLineDraft With {
+            result.Add(New VelratoQaidLineDraft With {
                 .TreeID = Convert.ToInt64(row("TreeID")),
                 .TreeCostID = costCenter,
                 .CurrID = currency,
@@ -105,7 +105,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
             })
             ' The counter line is in base currency at rate 1, with Currma equal to ma. Each pair
             ' therefore nets to zero in ma minus da.
-            result.Add(New SilaQaidLineDraft With {
+            result.Add(New VelratoQaidLineDraft With {
                 .TreeID = If(variance > 0D, profitAccount, lossAccount),
                 .TreeCostID = costCenter,
                 .CurrID = baseCurrency,
@@ -212,7 +212,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
     Private Shared Function CoerceCurrencyProfileStorage(
             connection As SqlConnection,
             transaction As SqlTransaction,
-            line As SilaQaidLineDraft) As Boolean
+            line As VelratoQaidLineDraft) As Boolean
         Dim definitions As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Using command As New SqlCommand(
             "SELECT c.name,TYPE_NAME(c.system_type_id) AS StorageType," &
@@ -314,7 +314,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
             source As DataSet,
             currencyMode As Boolean,
             defaultCurrency As Long,
-            defaultCost As Long) As List(Of SilaQaidLineDraft)
+            defaultCost As Long) As List(Of VelratoQaidLineDraft)
         ' Exactly one settings row and one static row are required.
         If source Is Nothing OrElse source.Tables("Prog").Rows.Count <> 1 OrElse
            source.Tables("Static").Rows.Count <> 1 Then Throw New InvalidOperationException("OPENING_SETTINGS")
@@ -323,7 +323,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         Dim baseCurrency As Long = CLng(OBJ.ToDec(prog("CurrID"), Nothing))
         Dim treeType As Long = CLng(OBJ.ToDec(prog("TreeType"), Nothing))
         Dim customerCostCenter As Long = CLng(OBJ.ToDec(s("TreeID_TahtAltashgelCost"), Nothing))
-        Dim result As New List(Of SilaQaidLineDraft)()
+        Dim result As New List(Of VelratoQaidLineDraft)()
         For Each account As DataRow In source.Tables("Accounts").Rows
             Dim treeID As Long = CLng(OBJ.ToDec(account("TreeID"), Nothing))
             If treeID <= 0 Then Continue For
@@ -333,7 +333,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
                     ' and a negative one goes to Currda as its absolute value.
                     Dim amount As Decimal = CDec(OBJ.ToDec(balance("TreeCurrMelsavel"), Nothing))
                     If CLng(OBJ.ToDec(balance("TreeID"), Nothing)) <> treeID OrElse amount = 0D Then Continue For
-                    result.Add(New SilaQaidLineDraft With {
+                    result.Add(New VelratoQaidLineDraft With {
                         .TreeID = treeID,
                         .TreeCostID = CLng(OBJ.ToDec(balance("TreeCostID"), Nothing)),
                         .CurrID = CLng(OBJ.ToDec(balance("CurrID"), Nothing)),
@@ -346,7 +346,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
                 Dim debit As Decimal = CDec(OBJ.ToDec(account("MelsavelFirstMa"), Nothing))
                 Dim credit As Decimal = CDec(OBJ.ToDec(account("MelsavelFirstDa"), Nothing))
                 If debit <> 0D OrElse credit <> 0D Then
-                    result.Add(New SilaQaidLineDraft With {
+                    result.Add(New VelratoQaidLineDraft With {
                         .TreeID = treeID,
                         .TreeCostID = CLng(OBJ.ToDec(account("TreeCostID"), Nothing)),
                         .CurrID = CLng(OBJ.ToDec(account("TreeCurrID"), Nothing)),
@@ -364,7 +364,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         Dim stockID As Long = CLng(OBJ.ToDec(s("TreeID_MakhzonLast"), Nothing))
         If stockID > 0 Then
             Dim total As Decimal = CDec(OBJ.ToDec(source.Tables("StockTotal").Rows(0)("Amount"), "n3"))
-            result.Add(New SilaQaidLineDraft With {
+            result.Add(New VelratoQaidLineDraft With {
                 .TreeID = stockID,
                 .TreeCostID = If(currencyMode, 0L, defaultCost),
                 .CurrID = If(currencyMode, baseCurrency, defaultCurrency),

@@ -6,7 +6,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         currencyMode As Boolean,
         defaultCurrency As Long,
         defaultCost As Long,
-        proposal As IList(Of SilaQaidLineDraft)) As SilaQaidBatchCommitResult
+        proposal As IList(Of VelratoQaidLineDraft)) As SilaQaidBatchCommitResult
         Dim authority = SilaQaidDocumentCommandService.CurrentAuthority.TryCapture()
         If authority Is Nothing OrElse request Is Nothing OrElse authority.Actor <> request.SaveUser Then
             Return SilaQaidBatchCommitResult.Failure(-1, "AUTHORITY_NOT_AVAILABLE", "", "")
@@ -61,12 +61,12 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
             currencyMode As Boolean,
             defaultCurrency As Long,
             defaultCost As Long,
-            proposal As IList(Of SilaQaidLineDraft),
+            proposal As IList(Of VelratoQaidLineDraft),
             connection As SqlClient.SqlConnection,
             transaction As SqlClient.SqlTransaction,
             createAuthorize As Func(Of SqlClient.SqlConnection, SqlClient.SqlTransaction, Long, Long, Boolean),
-            storedAuthorize As Func(Of SqlClient.SqlConnection, SqlClient.SqlTransaction, SilaJournalCommandRecordContext, String, Boolean),
-            lineAuthorize As Func(Of SilaQaidLineDraft, Boolean),
+            storedAuthorize As Func(Of SqlClient.SqlConnection, SqlClient.SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean),
+            lineAuthorize As Func(Of VelratoQaidLineDraft, Boolean),
             sourceAuthorize As Func(Of Boolean)) As SilaQaidBatchCommitResult
         ' Callers must supply a serializable transaction on this same connection.
         ' ReservedDocumentID must be 0 because an opening entry always takes a newly allocated
@@ -217,10 +217,10 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
     End Function
 
     Private Shared Function ValidateOpeningLine(
-        line As SilaQaidLineDraft,
-        context As SilaQaidLineValidationContext) As SilaQaidLineValidationResult
+        line As VelratoQaidLineDraft,
+        context As VelratoQaidLineValidationContext) As VelratoQaidLineValidationResult
         If line.Currma < 0D OrElse line.Currda < 0D OrElse line.ma < 0D OrElse line.da < 0D Then
-            Return SilaQaidLineValidationResult.IncompleteResult("OPENING_AMOUNT", "", "Currma")
+            Return VelratoQaidLineValidationResult.IncompleteResult("OPENING_AMOUNT", "", "Currma")
         End If
         ' Each line is validated twice, once holding only Currma and once only Currda, each at
         ' least 1. For example, Currma 0 and Currda 50 give probes (1, 0) and (0, 50), so a zero
@@ -232,20 +232,20 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
             Dim result = SilaQaidLineValidator.Validate(probe, context)
             If result.State <> SilaQaidLineValidationState.Valid Then Return result
         Next
-        Return SilaQaidLineValidationResult.ValidResult()
+        Return VelratoQaidLineValidationResult.ValidResult()
     End Function
 
     Private Shared Function ValidateRevaluationLine(
-        line As SilaQaidLineDraft,
-        context As SilaQaidLineValidationContext,
-        baseCurrency As Long) As SilaQaidLineValidationResult
+        line As VelratoQaidLineDraft,
+        context As VelratoQaidLineValidationContext,
+        baseCurrency As Long) As VelratoQaidLineValidationResult
         If line Is Nothing OrElse baseCurrency <= 0 Then
-            Return SilaQaidLineValidationResult.IncompleteResult("REVALUATION_CONTEXT", "", "CurrName")
+            Return VelratoQaidLineValidationResult.IncompleteResult("REVALUATION_CONTEXT", "", "CurrName")
         End If
         ' Exactly one of ma and da must be positive. Both zero or both positive fail this test.
         If line.ma < 0D OrElse line.da < 0D OrElse
            (line.ma > 0D) = (line.da > 0D) Then
-            Return SilaQaidLineValidationResult.IncompleteResult("REVALUATION_AMOUNT", "", "Currma")
+            Return VelratoQaidLineValidationResult.IncompleteResult("REVALUATION_AMOUNT", "", "Currma")
         End If
         Dim probe = line.CloneForSqlWrite()
         ' A foreign-currency line with no currency amounts is validated with its base amounts as
@@ -256,7 +256,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
             probe.Currda = line.da
         ElseIf line.CurrID <> baseCurrency OrElse line.CurrSarf <> 1D OrElse
                line.Currma <> line.ma OrElse line.Currda <> line.da Then
-            Return SilaQaidLineValidationResult.IncompleteResult("REVALUATION_AMOUNT", "", "Currma")
+            Return VelratoQaidLineValidationResult.IncompleteResult("REVALUATION_AMOUNT", "", "Currma")
         End If
         Return SilaQaidLineValidator.Validate(probe, context)
     End Function

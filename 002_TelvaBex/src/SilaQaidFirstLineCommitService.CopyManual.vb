@@ -12,11 +12,11 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
     Private Shared Function SaveLinesWithin(
             connection As SqlConnection,
             transaction As SqlTransaction,
-            lines As IList(Of SilaQaidLineDraft),
+            lines As IList(Of VelratoQaidLineDraft),
             qaidID As Int64,
             documentID As Int64,
             documentType As Int64,
-            context As SilaQaidLineValidationContext,
+            context As VelratoQaidLineValidationContext,
             Optional copyStoredRows As Boolean = False,
             Optional copyPayloads As IList(Of Dictionary(Of String, Object)) = Nothing,
             Optional revaluationBaseCurrency As Int64 = 0,
@@ -31,7 +31,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
                 Return SilaQaidBatchCommitResult.Failure(-1, "COPY_COLUMNS", "", "")
             End If
         End If
-        Dim validationContext = If(context, New SilaQaidLineValidationContext())
+        Dim validationContext = If(context, New VelratoQaidLineValidationContext())
         Dim result As New SilaQaidBatchCommitResult With {
             .Succeeded = True,
             .QaidID = qaidID,
@@ -52,7 +52,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
             End If
             ' The caller's draft is copied into a fresh object, so the identity and draft fields
             ' forced below never change the caller's list.
-            Dim line As New SilaQaidLineDraft()
+            Dim line As New VelratoQaidLineDraft()
             line.CopyPersistedValues(lines(index))
             line.IDNumber = 0
             line.QaidID = qaidID
@@ -83,7 +83,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
             ' The opening, receipt and cash profiles take precedence over revaluation, and the
             ' standard validator applies only when none is set. The revaluation branch validates
             ' the line itself, not validationLine.
-            Dim validation As SilaQaidLineValidationResult = If(
+            Dim validation As VelratoQaidLineValidationResult = If(
                 openingProfile OrElse receiptCopyProfile OrElse calculatedCashProfile,
                 ValidateOpeningLine(validationLine, validationContext),
                 If(revaluationBaseCurrency > 0,
@@ -132,7 +132,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
             End If
             ' The row read back must equal what was sent, with the new identity filled in. Any
             ' difference or a missing row fails with LINE_VERIFY.
-            Dim expected As New SilaQaidLineDraft()
+            Dim expected As New VelratoQaidLineDraft()
             expected.CopyPersistedValues(line)
             expected.IDNumber = savedID
             Dim persisted = SilaQaidLineSqlWriter.ReadPersistedLine(connection, transaction, qaidID, savedID)
@@ -261,10 +261,10 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
             sourceQaid As Int64, sourceSheet As Int64, sourceDocument As Int64,
             request As SilaQaidFirstLineCommitRequest,
             connection As SqlConnection, transaction As SqlTransaction,
-            sourceAuthorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean),
+            sourceAuthorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean),
             createAuthorize As Func(Of SqlConnection, SqlTransaction, Int64, Int64, Boolean),
-            storedAuthorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean),
-            lineAuthorize As Func(Of SqlConnection, SqlTransaction, SilaQaidLineDraft, Boolean)
+            storedAuthorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean),
+            lineAuthorize As Func(Of SqlConnection, SqlTransaction, VelratoQaidLineDraft, Boolean)
         ) As SilaQaidBatchCommitResult
         If request Is Nothing OrElse request.Line Is Nothing _
             OrElse sourceQaid <= 0 OrElse sourceSheet <= 0 OrElse sourceDocument <= 0 _
@@ -303,7 +303,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         If sourceNumber.Rows.Count <> 1 Then Return SilaQaidBatchCommitResult.Failure(-1, "COPY_SOURCE_NUMBER", "", "")
         Dim sourceHeader = SilaQaidDocumentCommandService.ReadManualHeader(connection, transaction, sourceQaid)
         Dim sourceRows = ReadBatchRows(connection, transaction, sourceQaid, 0L)
-        Dim targetLines As New List(Of SilaQaidLineDraft)()
+        Dim targetLines As New List(Of VelratoQaidLineDraft)()
         Dim nativeColumns = NativeCopyColumns(connection, transaction)
         Dim copyPayloads As New List(Of Dictionary(Of String, Object))()
         For Each sourceRow As DataRow In sourceRows.Rows

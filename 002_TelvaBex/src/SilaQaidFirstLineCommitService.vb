@@ -65,7 +65,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         source As String,
         request As SilaQaidFirstLineCommitRequest,
         authorize As Func(Of SqlConnection, SqlTransaction, Long, Long, Boolean),
-        authorizeStored As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean)) _
+        authorizeStored As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean)) _
         As SilaQaidFirstLineCommitResult
         Dim validationResult = ValidateRequest(request)
         If validationResult IsNot Nothing Then
@@ -85,7 +85,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         ' The line is saved from a fresh draft whose identity and document fields are zeroed, so
         ' no identity the caller's draft already holds is reused. The header values are filled in
         ' only after the header row exists.
-        Dim lineToSave = New SilaQaidLineDraft()
+        Dim lineToSave = New VelratoQaidLineDraft()
         lineToSave.CopyPersistedValues(request.Line)
         lineToSave.IDNumber = 0
         lineToSave.QaidID = 0
@@ -97,7 +97,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
 
         Dim validationContext = request.ValidationContext
         If validationContext Is Nothing Then
-            validationContext = New SilaQaidLineValidationContext()
+            validationContext = New VelratoQaidLineValidationContext()
         End If
 
         ' Normalize runs first, so Validate and the insert both see the normalized values.
@@ -231,8 +231,8 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
                             connection, transaction, lineToSave)
 
                         Dim newLineId As Long
-                        Dim expectedLine As SilaQaidLineDraft
-                        Dim persistedLine As SilaQaidLineDraft
+                        Dim expectedLine As VelratoQaidLineDraft
+                        Dim persistedLine As VelratoQaidLineDraft
                         Using command = SilaQaidLineSqlWriter.CreateSaveCommand(
                             connection, transaction, lineToSave)
                             SilaQaidLineSqlWriter.InheritInsertBranch(
@@ -263,7 +263,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
                         ' The expected row is the saved draft plus its new identity. It is
                         ' compared field by field with the row read back, and any difference
                         ' throws so the catch block rolls back.
-                        expectedLine = New SilaQaidLineDraft()
+                        expectedLine = New VelratoQaidLineDraft()
                         expectedLine.CopyPersistedValues(lineToSave)
                         expectedLine.IDNumber = newLineId
                         persistedLine = SilaQaidLineSqlWriter.ReadPersistedLine(connection, transaction, newQaidId, newLineId)
@@ -360,7 +360,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
     ''' </summary>
     Friend Shared Function CommitBatch(
         request As SilaQaidFirstLineCommitRequest,
-        lines As IList(Of SilaQaidLineDraft),
+        lines As IList(Of VelratoQaidLineDraft),
         connection As SqlConnection,
         transaction As SqlTransaction) As SilaQaidBatchCommitResult
         Dim authority = SilaQaidDocumentCommandService.CurrentAuthority.TryCapture()
@@ -379,7 +379,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
 
     Private Shared Function ExecuteCommitBatch(
         request As SilaQaidFirstLineCommitRequest,
-        lines As IList(Of SilaQaidLineDraft),
+        lines As IList(Of VelratoQaidLineDraft),
         connection As SqlConnection,
         transaction As SqlTransaction,
         authorize As Func(Of SqlConnection, SqlTransaction, Long, Long, Boolean)) _
@@ -391,11 +391,11 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
 
     Private Shared Function ExecuteCommitBatchWithStoredAuthority(
         request As SilaQaidFirstLineCommitRequest,
-        lines As IList(Of SilaQaidLineDraft),
+        lines As IList(Of VelratoQaidLineDraft),
         connection As SqlConnection,
         transaction As SqlTransaction,
         authorize As Func(Of SqlConnection, SqlTransaction, Long, Long, Boolean),
-        authorizeStored As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean)) _
+        authorizeStored As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean)) _
         As SilaQaidBatchCommitResult
         Return ExecuteCommitBatchCore(
             request, lines, connection, transaction,
@@ -404,11 +404,11 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
 
     Private Shared Function ExecuteCommitBatchCore(
         request As SilaQaidFirstLineCommitRequest,
-        lines As IList(Of SilaQaidLineDraft),
+        lines As IList(Of VelratoQaidLineDraft),
         connection As SqlConnection,
         transaction As SqlTransaction,
         authorize As Func(Of SqlConnection, SqlTransaction, Long, Long, Boolean),
-        authorizeStored As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean),
+        authorizeStored As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean),
         copyStoredRows As Boolean,
         Optional copyPayloads As IList(Of Dictionary(Of String, Object)) = Nothing,
         Optional revaluationBaseCurrency As Long = 0L,
@@ -554,8 +554,8 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         qaidID As Long,
         documentID As Long,
         documentType As Long,
-        lines As IList(Of SilaQaidLineDraft),
-        context As SilaQaidLineValidationContext,
+        lines As IList(Of VelratoQaidLineDraft),
+        context As VelratoQaidLineValidationContext,
         connection As SqlConnection,
         transaction As SqlTransaction) As SilaQaidBatchCommitResult
         Dim authority =
@@ -574,18 +574,18 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         qaidID As Long,
         documentID As Long,
         documentType As Long,
-        lines As IList(Of SilaQaidLineDraft),
-        context As SilaQaidLineValidationContext,
+        lines As IList(Of VelratoQaidLineDraft),
+        context As VelratoQaidLineValidationContext,
         connection As SqlConnection,
         transaction As SqlTransaction,
-        authorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean)) _
+        authorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean)) _
         As SilaQaidBatchCommitResult
         If lines Is Nothing OrElse lines.Count = 0 Then
             Return SilaQaidBatchCommitResult.Failure(
                 -1, "LINE", "The journal has no lines.")
         End If
 
-        Dim beforeCommand As SilaJournalCommandRecordContext = Nothing
+        Dim beforeCommand As VelratoJournalCommandRecordContext = Nothing
         ' The editable-journal context captured before the write is compared with a second capture
         ' taken afterwards, so a header that changed in between fails with
         ' HEADER_CHANGED_DURING_COMMAND.
@@ -608,7 +608,7 @@ Partial Friend NotInheritable Class SilaQaidFirstLineCommitService
         ' If SaveLinesWithin fails, its result is returned without the after-write checks, and the
         ' caller's transaction holds whatever was written.
         If saved.Succeeded Then
-            Dim afterCommand As SilaJournalCommandRecordContext = Nothing
+            Dim afterCommand As VelratoJournalCommandRecordContext = Nothing
             authorizationFailure =
                 SilaQaidDocumentCommandService.CheckEditableManual(
                     connection, transaction,

@@ -25,8 +25,8 @@ Friend Class SilaQaidFirstLineCommitRequest
     Public Property ReminderTime As TimeSpan?
     Public Property RolloverID As Long
     Public Property DocumentClassification As Integer
-    Public Property ValidationContext As SilaQaidLineValidationContext
-    Public Property Line As SilaQaidLineDraft
+    Public Property ValidationContext As VelratoQaidLineValidationContext
+    Public Property Line As VelratoQaidLineDraft
 End Class
 
 Friend Class SilaQaidFirstLineCommitResult
@@ -35,7 +35,7 @@ Friend Class SilaQaidFirstLineCommitResult
     Public Property QaidID As Long
     Public Property IDNumber As Long
     Public Property DocumentNo As String = ""
-    Public Property PersistedLine As SilaQaidLineDraft
+    Public Property PersistedLine As VelratoQaidLineDraft
     Public Property ErrorCode As String = ""
     Public Property ErrorMessage As String = ""
     Public Property FocusField As String = ""
@@ -43,7 +43,7 @@ Friend Class SilaQaidFirstLineCommitResult
     ''' <summary>
     ''' A null documentNo is stored as an empty string. The error fields keep their empty defaults.
     ''' </summary>
-    Public Shared Function Success(qaidMalyID As Long, qaidID As Long, idNumber As Long, documentNo As String, persistedLine As SilaQaidLineDraft) As SilaQaidFirstLineCommitResult
+    Public Shared Function Success(qaidMalyID As Long, qaidID As Long, idNumber As Long, documentNo As String, persistedLine As VelratoQaidLineDraft) As SilaQaidFirstLineCommitResult
         Return New SilaQaidFirstLineCommitResult With {
             .Succeeded = True,
             .QaidMalyID = qaidMalyID,
@@ -85,11 +85,11 @@ Friend Class SilaQaidBatchCommitResult
     ''' </summary>
     Friend Property WitnessConnection As Data.SqlClient.SqlConnection
     Friend Property WitnessTransaction As Data.SqlClient.SqlTransaction
-    Friend Property BranchLineWitness As SilaQaidLineDraft
+    Friend Property BranchLineWitness As VelratoQaidLineDraft
     Friend Property HeaderBranchWitness As Dictionary(Of String, Long)
     Friend Property CopyCreateAuthorize As Func(Of Data.SqlClient.SqlConnection, Data.SqlClient.SqlTransaction, Long, Long, Boolean)
-    Friend Property CopyStoredAuthorize As Func(Of Data.SqlClient.SqlConnection, Data.SqlClient.SqlTransaction, SilaJournalCommandRecordContext, String, Boolean)
-    Friend Property CopyLineAuthorize As Func(Of Data.SqlClient.SqlConnection, Data.SqlClient.SqlTransaction, SilaQaidLineDraft, Boolean)
+    Friend Property CopyStoredAuthorize As Func(Of Data.SqlClient.SqlConnection, Data.SqlClient.SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean)
+    Friend Property CopyLineAuthorize As Func(Of Data.SqlClient.SqlConnection, Data.SqlClient.SqlTransaction, VelratoQaidLineDraft, Boolean)
     Friend Property CopyActor As Long
     Friend Property CopySheet As Long
     Friend Property CopyTargetBranch As Long
@@ -113,11 +113,11 @@ Friend Class SilaQaidBatchCommitResult
     Friend Property ReceiptCopyHeader As DataTable
     Friend Property ReceiptCopyRows As DataTable
     Friend Property ReceiptCopyView As Func(Of DataTable, DataTable, Boolean)
-    Friend Property ReceiptCopyLine As Func(Of SilaQaidLineDraft, Boolean)
-    Friend Property CopySourceRecord As SilaJournalCommandRecordContext
+    Friend Property ReceiptCopyLine As Func(Of VelratoQaidLineDraft, Boolean)
+    Friend Property CopySourceRecord As VelratoJournalCommandRecordContext
     Friend Property CopySourceHeader As DataTable
     Friend Property CopySourceRows As DataTable
-    Friend Property CopySourceAuthorize As Func(Of Data.SqlClient.SqlConnection, Data.SqlClient.SqlTransaction, SilaJournalCommandRecordContext, String, Boolean)
+    Friend Property CopySourceAuthorize As Func(Of Data.SqlClient.SqlConnection, Data.SqlClient.SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean)
     ''' <summary>
     ''' This stays -1 unless Failure or a caller sets it, so -1 means no failing line was recorded.
     ''' </summary>

@@ -28,7 +28,7 @@ Friend NotInheritable Class SilaQaidHeaderEditService
 
     Private Shared Function ExecuteHeaderUpdate(ByVal source As String, ByVal expectedSheet As Long,
                                                 ByVal request As SilaQaidHeaderEditRequest,
-                                                ByVal authorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String,
+                                                ByVal authorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String,
                                                                         Boolean)) As SilaQaidHeaderEditResult
         If request Is Nothing OrElse request.QaidID <= 0 OrElse request.DocumentID <= 0 Then
             Return SilaQaidHeaderEditResult.Failure("INVALID_IDENTITY")
@@ -42,7 +42,7 @@ Friend NotInheritable Class SilaQaidHeaderEditService
                 ' Serializable keeps the rows read by the editability check locked until commit,
                 ' so the header cannot change between the check and the update.
                 Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
-                    Dim identity As SilaJournalCommandRecordContext = Nothing
+                    Dim identity As VelratoJournalCommandRecordContext = Nothing
                     Dim failure = SilaQaidDocumentCommandService.CheckEditableManual(connection, transaction,
                         request.QaidID, expectedSheet, request.DocumentID, authorize, identity)
                     ' Returning inside the Using disposes the transaction uncommitted, which rolls
@@ -94,7 +94,7 @@ Friend NotInheritable Class SilaQaidHeaderEditService
                     End Using
                     ' The second check must yield the same identity as the first, otherwise the
                     ' write is discarded.
-                    Dim afterIdentity As SilaJournalCommandRecordContext = Nothing
+                    Dim afterIdentity As VelratoJournalCommandRecordContext = Nothing
                     failure = SilaQaidDocumentCommandService.CheckEditableManual(connection, transaction,
                         request.QaidID, expectedSheet, request.DocumentID, authorize, afterIdentity)
                     If failure <> "" Then Return SilaQaidHeaderEditResult.Failure(failure)

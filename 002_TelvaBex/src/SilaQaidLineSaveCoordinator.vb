@@ -10,26 +10,26 @@ Friend NotInheritable Class SilaQaidLineSaveCoordinator
         _writer = writer
     End Sub
 
-    Public Function Save(draft As SilaQaidLineDraft,
-                         context As SilaQaidLineValidationContext) As SilaQaidLineSaveResult
-        If draft Is Nothing Then Return SilaQaidLineSaveResult.EmptyResult()
+    Public Function Save(draft As VelratoQaidLineDraft,
+                         context As VelratoQaidLineValidationContext) As VelratoQaidLineSaveResult
+        If draft Is Nothing Then Return VelratoQaidLineSaveResult.EmptyResult()
         ' Set by PublishKnownSave when the writer committed the line but copying it back into the
         ' draft failed. Saving again is refused so the same line is not written twice before the
         ' entry is reloaded.
-        If draft.RequiresReconcile Then Return SilaQaidLineSaveResult.Failure("", "", "COMMIT_OUTCOME_UNKNOWN")
+        If draft.RequiresReconcile Then Return VelratoQaidLineSaveResult.Failure("", "", "COMMIT_OUTCOME_UNKNOWN")
 
         ' Normalize changes the draft in place and runs first, so Validate checks the tidied
         ' values.
         SilaQaidLineValidator.Normalize(draft, context)
         Dim validation = SilaQaidLineValidator.Validate(draft, context)
-        If validation.State = SilaQaidLineValidationState.Empty Then Return SilaQaidLineSaveResult.EmptyResult()
-        If validation.State <> SilaQaidLineValidationState.Valid Then Return SilaQaidLineSaveResult.Incomplete(validation)
+        If validation.State = SilaQaidLineValidationState.Empty Then Return VelratoQaidLineSaveResult.EmptyResult()
+        If validation.State <> SilaQaidLineValidationState.Valid Then Return VelratoQaidLineSaveResult.Incomplete(validation)
 
         ' Only the check and setting of the flag are locked. The writer call runs unlocked, so a
         ' second caller gets BUSY at once and does not wait.
         SyncLock _syncRoot
             If _saving Then
-                Return SilaQaidLineSaveResult.Failure("A save is already in progress.", "", "BUSY")
+                Return VelratoQaidLineSaveResult.Failure("A save is already in progress.", "", "BUSY")
             End If
             _saving = True
         End SyncLock
@@ -42,11 +42,11 @@ Friend NotInheritable Class SilaQaidLineSaveCoordinator
                 Return PublishKnownSave(draft, saved)
             End If
             If saved Is Nothing Then
-                Return SilaQaidLineSaveResult.Failure("The writer did not return a result.", "", "SAVE_FAILED")
+                Return VelratoQaidLineSaveResult.Failure("The writer did not return a result.", "", "SAVE_FAILED")
             End If
-            Return SilaQaidLineSaveResult.Failure(saved.ErrorMessage, saved.FocusField, saved.ErrorCode)
+            Return VelratoQaidLineSaveResult.Failure(saved.ErrorMessage, saved.FocusField, saved.ErrorCode)
         Catch ex As Exception
-            Return SilaQaidLineSaveResult.Failure(ex.Message, "", "SAVE_FAILED")
+            Return VelratoQaidLineSaveResult.Failure(ex.Message, "", "SAVE_FAILED")
         Finally
             ' Cleared on every path, including exceptions. Otherwise every later save would return
             ' BUSY.
@@ -59,8 +59,8 @@ Friend NotInheritable Class SilaQaidLineSaveCoordinator
     ''' <summary>
     ''' Precondition: a committed save with a positive ID. Anything else throws.
     ''' </summary>
-    Friend Shared Function PublishKnownSave(draft As SilaQaidLineDraft,
-                                            saved As SilaQaidLineSaveResult) As SilaQaidLineSaveResult
+    Friend Shared Function PublishKnownSave(draft As VelratoQaidLineDraft,
+                                            saved As VelratoQaidLineSaveResult) As VelratoQaidLineSaveResult
         If draft Is Nothing OrElse saved Is Nothing OrElse saved.Status <> SilaQaidLineSaveStatus.Saved OrElse saved.IDNumber <= 0 Then
             Throw New ArgumentException("Known save required.")
         End If
@@ -71,10 +71,10 @@ Friend NotInheritable Class SilaQaidLineSaveCoordinator
             End If
             draft.IDNumber = saved.IDNumber
             draft.AcceptPersisted()
-            Return SilaQaidLineSaveResult.Success(saved.IDNumber, draft)
+            Return VelratoQaidLineSaveResult.Success(saved.IDNumber, draft)
         Catch
             draft.RequiresReconcile = True
-            Return SilaQaidLineSaveResult.Success(saved.IDNumber, If(saved.PersistedLine, draft))
+            Return VelratoQaidLineSaveResult.Success(saved.IDNumber, If(saved.PersistedLine, draft))
         End Try
     End Function
 End Class

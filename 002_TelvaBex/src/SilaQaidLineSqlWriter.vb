@@ -14,12 +14,12 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
         _expectedDocumentType = expectedDocumentType
     End Sub
 
-    Public Function SaveLine(draft As SilaQaidLineDraft) As SilaQaidLineSaveResult Implements ISilaQaidLineWriter.SaveLine
+    Public Function SaveLine(draft As VelratoQaidLineDraft) As VelratoQaidLineSaveResult Implements ISilaQaidLineWriter.SaveLine
         Dim authority = SilaQaidDocumentCommandService.CurrentAuthority.TryCapture()
-        If authority Is Nothing Then Return SilaQaidLineSaveResult.Failure("", "", "AUTHORITY_NOT_AVAILABLE")
+        If authority Is Nothing Then Return VelratoQaidLineSaveResult.Failure("", "", "AUTHORITY_NOT_AVAILABLE")
         ' A draft whose earlier commit outcome is unknown is never saved again until it has
         ' been reconciled.
-        If draft IsNot Nothing AndAlso draft.RequiresReconcile Then Return SilaQaidLineSaveResult.Failure("", "", "COMMIT_OUTCOME_UNKNOWN")
+        If draft IsNot Nothing AndAlso draft.RequiresReconcile Then Return VelratoQaidLineSaveResult.Failure("", "", "COMMIT_OUTCOME_UNKNOWN")
 
         Dim result = ExecuteLineSave(_connectionString, _expectedDocumentType, draft, AddressOf authority.Allows)
         ' This mark makes later SaveLine calls for this draft fail at the check above.
@@ -27,18 +27,18 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
         Return result
     End Function
 
-    Private Shared Function ExecuteLineSave(source As String, expectedSheet As Long, draft As SilaQaidLineDraft, authorize As Func(Of SqlConnection, SqlTransaction, SilaJournalCommandRecordContext, String, Boolean)) As SilaQaidLineSaveResult
-        If draft Is Nothing OrElse draft.QaidID <= 0 Then Return SilaQaidLineSaveResult.Failure("The journal header must be saved before its line.", "", "HEADER_IDENTITY")
-        If draft.RequiresReconcile Then Return SilaQaidLineSaveResult.Failure("", "", "COMMIT_OUTCOME_UNKNOWN")
+    Private Shared Function ExecuteLineSave(source As String, expectedSheet As Long, draft As VelratoQaidLineDraft, authorize As Func(Of SqlConnection, SqlTransaction, VelratoJournalCommandRecordContext, String, Boolean)) As VelratoQaidLineSaveResult
+        If draft Is Nothing OrElse draft.QaidID <= 0 Then Return VelratoQaidLineSaveResult.Failure("The journal header must be saved before its line.", "", "HEADER_IDENTITY")
+        If draft.RequiresReconcile Then Return VelratoQaidLineSaveResult.Failure("", "", "COMMIT_OUTCOME_UNKNOWN")
         ' All later steps, including ResolvePendingParty setting TreeID, work on the object
         ' returned by CloneForSqlWrite.
         draft = draft.CloneForSqlWrite()
         Dim headerEditSnapshot = TryCast(draft.PendingHeaderSnapshot, SilaJournalHeaderEdit)
-        If draft.PendingHeaderSnapshot IsNot Nothing AndAlso headerEditSnapshot Is Nothing Then Return SilaQaidLineSaveResult.Failure("", "", "HEADER_SNAPSHOT_REQUIRED")
+        If draft.PendingHeaderSnapshot IsNot Nothing AndAlso headerEditSnapshot Is Nothing Then Return VelratoQaidLineSaveResult.Failure("", "", "HEADER_SNAPSHOT_REQUIRED")
         Dim committed = False
         ' Only a pending line (DocumentWait = 1) that is not deleted and belongs to this
         ' writer's document type can be saved through this path.
-        If draft.DocumentType <> expectedSheet OrElse draft.DocumentID <= 0 OrElse draft.DocumentWait <> 1 OrElse draft.Del <> 0 Then Return SilaQaidLineSaveResult.Failure("", "", "INVALID_LINE_STATE")
+        If draft.DocumentType <> expectedSheet OrElse draft.DocumentID <= 0 OrElse draft.DocumentWait <> 1 OrElse draft.Del <> 0 Then Return VelratoQaidLineSaveResult.Failure("", "", "INVALID_LINE_STATE")
 
         Try
             Using connection = New SqlConnection(source)
@@ -48,42 +48,42 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
                 ' transaction without Commit rolls it back, which is why early Returns need no
                 ' explicit Rollback.
                 Using tx = connection.BeginTransaction(System.Data.IsolationLevel.Serializable)
-                    Dim authoredContext As SilaJournalCommandRecordContext = Nothing
+                    Dim authoredContext As VelratoJournalCommandRecordContext = Nothing
                     ' This runs first because it both checks permission and captures the
                     ' header context. Later steps compare against that context to detect a
                     ' header that changed during the command.
                     Dim failureCode = SilaQaidDocumentCommandService.CheckEditableManual(connection, tx, draft.QaidID, expectedSheet, draft.DocumentID, authorize, authoredContext)
-                    If failureCode <> "" Then Return SilaQaidLineSaveResult.Failure("", "", failureCode)
+                    If failureCode <> "" Then Return VelratoQaidLineSaveResult.Failure("", "", failureCode)
                     Dim lockedHeader As DataTable = Nothing
                     If headerEditSnapshot IsNot Nothing Then
                         lockedHeader = SilaQaidDocumentCommandService.ReadManualHeader(connection, tx, draft.QaidID)
-                        If Not headerEditSnapshot.Matches(lockedHeader) Then Return SilaQaidLineSaveResult.Failure("", "", "STALE_HEADER")
+                        If Not headerEditSnapshot.Matches(lockedHeader) Then Return VelratoQaidLineSaveResult.Failure("", "", "STALE_HEADER")
                     End If
                     ' An existing line needs the values it was opened with. Otherwise a
                     ' concurrent edit could not be detected.
-                    If draft.IDNumber > 0 AndAlso Not draft.HasOpeningWitness Then Return SilaQaidLineSaveResult.Failure("", "", "LINE_SNAPSHOT_REQUIRED")
+                    If draft.IDNumber > 0 AndAlso Not draft.HasOpeningWitness Then Return VelratoQaidLineSaveResult.Failure("", "", "LINE_SNAPSHOT_REQUIRED")
                     ' A missing stored line passes Nothing to OpeningMatches.
-                    If draft.IDNumber > 0 AndAlso Not draft.OpeningMatches(ReadPersistedLine(connection, tx, draft.QaidID, draft.IDNumber)) Then Return SilaQaidLineSaveResult.Failure("", "", "STALE_LINE")
+                    If draft.IDNumber > 0 AndAlso Not draft.OpeningMatches(ReadPersistedLine(connection, tx, draft.QaidID, draft.IDNumber)) Then Return VelratoQaidLineSaveResult.Failure("", "", "STALE_LINE")
 
                     ' This locks the header row and checks that it is still manual, matches
                     ' the document, is not deleted, is still pending, and is not completed.
                     Dim headerCode = ValidateEditableJournal(connection, tx, draft.QaidID, draft.DocumentID, expectedSheet)
                     If headerCode <> "" Then
                         tx.Rollback()
-                        Return SilaQaidLineSaveResult.Failure(headerCode, "", "HEADER_NOT_EDITABLE")
+                        Return VelratoQaidLineSaveResult.Failure(headerCode, "", "HEADER_NOT_EDITABLE")
                     End If
                     ' This may replace TreeID on the working draft with the party's leaf
                     ' account, so it must run before ValidateReferences checks TreeID.
                     Dim partyCode = ResolvePendingParty(connection, tx, draft)
                     If partyCode <> "" Then
                         tx.Rollback()
-                        Return SilaQaidLineSaveResult.Failure(partyCode, "TreeName", "PARTY_LINK")
+                        Return VelratoQaidLineSaveResult.Failure(partyCode, "TreeName", "PARTY_LINK")
                     End If
                     Dim focusField = ""
                     Dim referenceCode = ValidateReferences(connection, tx, draft, focusField)
                     If referenceCode <> "" Then
                         tx.Rollback()
-                        Return SilaQaidLineSaveResult.Failure(referenceCode, focusField, "REFERENCE")
+                        Return VelratoQaidLineSaveResult.Failure(referenceCode, focusField, "REFERENCE")
                     End If
                     ' The branch is captured before any write so that it can be compared after
                     ' the write.
@@ -91,7 +91,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
                     ' The header delta is applied only after every check has passed and inside
                     ' the same transaction. A later failure therefore undoes the header change
                     ' together with the line.
-                    If Not SilaQaidDocumentCommandService.ApplyHeaderDeltaWithin(connection, tx, authoredContext, headerEditSnapshot) Then Return SilaQaidLineSaveResult.Failure("", "", "HEADER_NOT_UPDATED")
+                    If Not SilaQaidDocumentCommandService.ApplyHeaderDeltaWithin(connection, tx, authoredContext, headerEditSnapshot) Then Return VelratoQaidLineSaveResult.Failure("", "", "HEADER_NOT_UPDATED")
 
                     Dim savedIdentity As Long
                     Using command = CreateSaveCommand(connection, tx, draft)
@@ -101,7 +101,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
                         savedIdentity = SilaQaidDocumentCommandService.ReadOneIdentity(command, "IDNumber")
                         If savedIdentity <= 0 Then
                             tx.Rollback()
-                            Return SilaQaidLineSaveResult.Failure("The database did not return the saved journal-line serial.", "", "LINE_IDENTITY")
+                            Return VelratoQaidLineSaveResult.Failure("The database did not return the saved journal-line serial.", "", "LINE_IDENTITY")
                         End If
                     End Using
 
@@ -120,35 +120,35 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
                     Dim saved = ReadPersistedLine(connection, tx, draft.QaidID, savedIdentity)
                     If saved Is Nothing OrElse Not PersistedMatches(WithIdentity(draft, savedIdentity), saved) Then
                         tx.Rollback()
-                        Return SilaQaidLineSaveResult.Failure("The saved journal line could not be verified.", "", "LINE_VERIFY")
+                        Return VelratoQaidLineSaveResult.Failure("The saved journal line could not be verified.", "", "LINE_VERIFY")
                     End If
-                    Dim verifiedContext As SilaJournalCommandRecordContext = Nothing
+                    Dim verifiedContext As VelratoJournalCommandRecordContext = Nothing
                     ' Permission and editability are checked again after the write. The header
                     ' identity must be the same one captured at the start.
                     failureCode = SilaQaidDocumentCommandService.CheckEditableManual(connection, tx, draft.QaidID, expectedSheet, draft.DocumentID, authorize, verifiedContext)
-                    If failureCode <> "" Then Return SilaQaidLineSaveResult.Failure("", "", failureCode)
-                    If Not authoredContext.SameIdentity(verifiedContext) Then Return SilaQaidLineSaveResult.Failure("", "", "HEADER_CHANGED_DURING_COMMAND")
+                    If failureCode <> "" Then Return VelratoQaidLineSaveResult.Failure("", "", failureCode)
+                    If Not authoredContext.SameIdentity(verifiedContext) Then Return VelratoQaidLineSaveResult.Failure("", "", "HEADER_CHANGED_DURING_COMMAND")
                     If headerEditSnapshot IsNot Nothing Then
                         Dim postWriteHeader = SilaQaidDocumentCommandService.ReadManualHeader(connection, tx, draft.QaidID)
                         ' The header read after the write must equal the locked header with
                         ' exactly the edits from the snapshot applied.
-                        If Not SilaJournalHeaderEdit.MatchesCommitted(lockedHeader, postWriteHeader, headerEditSnapshot) Then Return SilaQaidLineSaveResult.Failure("", "", "HEADER_VERIFY")
+                        If Not SilaJournalHeaderEdit.MatchesCommitted(lockedHeader, postWriteHeader, headerEditSnapshot) Then Return VelratoQaidLineSaveResult.Failure("", "", "HEADER_VERIFY")
                     End If
-                    If Not VerifyBranchWitness(connection, tx, draft, savedIdentity, branchWitness) Then Return SilaQaidLineSaveResult.Failure("", "", "BRANCH_CHANGED_DURING_SAVE")
+                    If Not VerifyBranchWitness(connection, tx, draft, savedIdentity, branchWitness) Then Return VelratoQaidLineSaveResult.Failure("", "", "BRANCH_CHANGED_DURING_SAVE")
                     committed = True
                     tx.Commit()
-                    Return SilaQaidLineSaveResult.Success(savedIdentity, saved)
+                    Return VelratoQaidLineSaveResult.Success(savedIdentity, saved)
                 End Using
             End Using
         Catch ex As Exception
             ' The flag is set just before Commit, so an exception with it true means Commit
             ' itself failed and the row may or may not be saved. That case becomes
             ' COMMIT_OUTCOME_UNKNOWN instead of an ordinary SQL failure code.
-            Return SilaQaidLineSaveResult.Failure("", "", If(committed, "COMMIT_OUTCOME_UNKNOWN", SilaQaidSqlFailureCode.FromException(ex)))
+            Return VelratoQaidLineSaveResult.Failure("", "", If(committed, "COMMIT_OUTCOME_UNKNOWN", SilaQaidSqlFailureCode.FromException(ex)))
         End Try
     End Function
 
-    Friend Shared Function CaptureBranchWitness(connection As SqlConnection, transaction As SqlTransaction, draft As SilaQaidLineDraft) As Dictionary(Of String, Long)
+    Friend Shared Function CaptureBranchWitness(connection As SqlConnection, transaction As SqlTransaction, draft As VelratoQaidLineDraft) As Dictionary(Of String, Long)
         Dim witness As New Dictionary(Of String, Long)(StringComparer.Ordinal)
         Dim schema As Integer
         ' Bit 1 means TblQaidNo has BranchID and bit 2 means TblQaid has it. For example, both
@@ -169,7 +169,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
         Return witness
     End Function
 
-    Private Shared Function ReadSavedBranch(connection As SqlConnection, transaction As SqlTransaction, draft As SilaQaidLineDraft, lineID As Long) As Long
+    Private Shared Function ReadSavedBranch(connection As SqlConnection, transaction As SqlTransaction, draft As VelratoQaidLineDraft, lineID As Long) As Long
         ' A lineID of 0 reads the header row and any other value reads that line.
         ' UPDLOCK,HOLDLOCK keeps the row locked until the transaction ends, so the branch
         ' cannot change between capture and verify.
@@ -205,13 +205,13 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
         End If
     End Sub
 
-    Friend Shared Function VerifyBranchWitness(connection As SqlConnection, transaction As SqlTransaction, draft As SilaQaidLineDraft, savedLine As Long, witness As Dictionary(Of String, Long)) As Boolean
+    Friend Shared Function VerifyBranchWitness(connection As SqlConnection, transaction As SqlTransaction, draft As VelratoQaidLineDraft, savedLine As Long, witness As Dictionary(Of String, Long)) As Boolean
         If witness.ContainsKey("header") AndAlso ReadSavedBranch(connection, transaction, draft, 0) <> witness("header") Then Return False
         Return Not witness.ContainsKey("line") OrElse ReadSavedBranch(connection, transaction, draft, savedLine) = witness("line")
     End Function
 
-    Public Function LoadLines(qaidID As Long) As List(Of SilaQaidLineDraft)
-        Dim rows As New List(Of SilaQaidLineDraft)()
+    Public Function LoadLines(qaidID As Long) As List(Of VelratoQaidLineDraft)
+        Dim rows As New List(Of VelratoQaidLineDraft)()
         ' Identities of 0 or less return an empty list without touching the database.
         If qaidID <= 0 Then Return rows
         Using connection = New SqlConnection(_connectionString)
@@ -227,18 +227,18 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
         Return rows
     End Function
 
-    Public Function SaveLineOrder(lines As IList(Of SilaQaidLineDraft), headerEdits As SilaJournalHeaderEdit) As SilaQaidLineSaveResult
+    Public Function SaveLineOrder(lines As IList(Of VelratoQaidLineDraft), headerEdits As SilaJournalHeaderEdit) As VelratoQaidLineSaveResult
         ' An empty list or missing header edits is rejected before any authority or database
         ' work.
-        If lines Is Nothing OrElse lines.Count = 0 OrElse headerEdits Is Nothing Then Return SilaQaidLineSaveResult.Failure("", "", "HEADER_SNAPSHOT_REQUIRED")
+        If lines Is Nothing OrElse lines.Count = 0 OrElse headerEdits Is Nothing Then Return VelratoQaidLineSaveResult.Failure("", "", "HEADER_SNAPSHOT_REQUIRED")
         Dim authority = SilaQaidDocumentCommandService.CurrentAuthority.TryCapture()
-        If authority Is Nothing Then Return SilaQaidLineSaveResult.Failure("", "", "AUTHORITY_NOT_AVAILABLE")
-        Dim ordered As New List(Of SilaQaidLineDraft)()
+        If authority Is Nothing Then Return VelratoQaidLineSaveResult.Failure("", "", "AUTHORITY_NOT_AVAILABLE")
+        Dim ordered As New List(Of VelratoQaidLineDraft)()
         Dim lineIDs As New List(Of Long)()
         For Each draft In lines
             ' Reordering is allowed only when every line is already saved, unchanged and not
             ' awaiting reconcile. A single such line blocks the whole order.
-            If draft Is Nothing OrElse draft.IDNumber <= 0 OrElse draft.IsDirty OrElse draft.RequiresReconcile Then Return SilaQaidLineSaveResult.Failure("", "", "LINE_ORDER_UNSAVED_LINES")
+            If draft Is Nothing OrElse draft.IDNumber <= 0 OrElse draft.IsDirty OrElse draft.RequiresReconcile Then Return VelratoQaidLineSaveResult.Failure("", "", "LINE_ORDER_UNSAVED_LINES")
             ordered.Add(draft.CloneForSqlWrite())
             ' The position in this list becomes the line's new order number.
             lineIDs.Add(draft.IDNumber)
@@ -250,40 +250,40 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
             Using connection = New SqlConnection(_connectionString)
                 connection.Open()
                 Using tx = connection.BeginTransaction(System.Data.IsolationLevel.Serializable)
-                    Dim authorizedHeader As SilaJournalCommandRecordContext = Nothing
+                    Dim authorizedHeader As VelratoJournalCommandRecordContext = Nothing
                     Dim failureCode = SilaQaidDocumentCommandService.CheckEditableManual(connection, tx, identity.QaidID, _expectedDocumentType, identity.DocumentID, AddressOf authority.Allows, authorizedHeader)
-                    If failureCode <> "" Then Return SilaQaidLineSaveResult.Failure("", "", failureCode)
+                    If failureCode <> "" Then Return VelratoQaidLineSaveResult.Failure("", "", failureCode)
                     Dim lockedHeader = SilaQaidDocumentCommandService.ReadManualHeader(connection, tx, identity.QaidID)
-                    If Not headerEdits.Matches(lockedHeader) Then Return SilaQaidLineSaveResult.Failure("", "", "STALE_HEADER")
+                    If Not headerEdits.Matches(lockedHeader) Then Return VelratoQaidLineSaveResult.Failure("", "", "STALE_HEADER")
                     ' The order-column schema must exist before any order is applied.
-                    If Not SilaDocumentLineOrder.IsReady(connection, tx, False) Then Return SilaQaidLineSaveResult.Failure("", "", "LINE_ORDER_SCHEMA_REQUIRED")
+                    If Not SilaDocumentLineOrder.IsReady(connection, tx, False) Then Return VelratoQaidLineSaveResult.Failure("", "", "LINE_ORDER_SCHEMA_REQUIRED")
                     Dim branchWitnesses As New List(Of Dictionary(Of String, Long))()
                     For Each draft In ordered
                         ' Every line must belong to the same journal, document and document
                         ' type as the first one.
-                        If draft.QaidID <> identity.QaidID OrElse draft.DocumentID <> identity.DocumentID OrElse draft.DocumentType <> _expectedDocumentType Then Return SilaQaidLineSaveResult.Failure("", "", "INVALID_LINE_STATE")
+                        If draft.QaidID <> identity.QaidID OrElse draft.DocumentID <> identity.DocumentID OrElse draft.DocumentType <> _expectedDocumentType Then Return VelratoQaidLineSaveResult.Failure("", "", "INVALID_LINE_STATE")
                         Dim persisted = ReadPersistedLine(connection, tx, identity.QaidID, draft.IDNumber)
                         ' Each line must still match both the values it was opened with and
                         ' its full stored state. Otherwise another user edited it.
-                        If Not draft.OpeningMatches(persisted) OrElse Not PersistedMatches(draft, persisted) Then Return SilaQaidLineSaveResult.Failure("", "", "STALE_LINE")
+                        If Not draft.OpeningMatches(persisted) OrElse Not PersistedMatches(draft, persisted) Then Return VelratoQaidLineSaveResult.Failure("", "", "STALE_LINE")
                         branchWitnesses.Add(CaptureBranchWitness(connection, tx, draft))
                     Next
-                    If Not SilaQaidDocumentCommandService.ApplyHeaderDeltaWithin(connection, tx, authorizedHeader, headerEdits) Then Return SilaQaidLineSaveResult.Failure("", "", "HEADER_NOT_UPDATED")
+                    If Not SilaQaidDocumentCommandService.ApplyHeaderDeltaWithin(connection, tx, authorizedHeader, headerEdits) Then Return VelratoQaidLineSaveResult.Failure("", "", "HEADER_NOT_UPDATED")
                     SilaDocumentLineOrder.ApplyWithin(connection, tx, False, _expectedDocumentType, identity.QaidID, lineIDs)
                     For index = 0 To ordered.Count - 1
                         Dim draft = ordered(index)
                         ' Order numbers start at 1. For example, the third line in the list is
                         ' expected to read back with SilaLineOrder 3.
                         draft.SilaLineOrder = index + 1
-                        If Not PersistedMatches(draft, ReadPersistedLine(connection, tx, identity.QaidID, draft.IDNumber)) OrElse Not VerifyBranchWitness(connection, tx, draft, draft.IDNumber, branchWitnesses(index)) Then Return SilaQaidLineSaveResult.Failure("", "", "LINE_ORDER_VERIFY")
+                        If Not PersistedMatches(draft, ReadPersistedLine(connection, tx, identity.QaidID, draft.IDNumber)) OrElse Not VerifyBranchWitness(connection, tx, draft, draft.IDNumber, branchWitnesses(index)) Then Return VelratoQaidLineSaveResult.Failure("", "", "LINE_ORDER_VERIFY")
                     Next
-                    Dim verifiedHeader As SilaJournalCommandRecordContext = Nothing
+                    Dim verifiedHeader As VelratoJournalCommandRecordContext = Nothing
                     failureCode = SilaQaidDocumentCommandService.CheckEditableManual(connection, tx, identity.QaidID, _expectedDocumentType, identity.DocumentID, AddressOf authority.Allows, verifiedHeader)
-                    If failureCode <> "" OrElse Not authorizedHeader.SameIdentity(verifiedHeader) Then Return SilaQaidLineSaveResult.Failure("", "", "HEADER_CHANGED_DURING_COMMAND")
-                    If Not SilaJournalHeaderEdit.MatchesCommitted(lockedHeader, SilaQaidDocumentCommandService.ReadManualHeader(connection, tx, identity.QaidID), headerEdits) Then Return SilaQaidLineSaveResult.Failure("", "", "HEADER_VERIFY")
+                    If failureCode <> "" OrElse Not authorizedHeader.SameIdentity(verifiedHeader) Then Return VelratoQaidLineSaveResult.Failure("", "", "HEADER_CHANGED_DURING_COMMAND")
+                    If Not SilaJournalHeaderEdit.MatchesCommitted(lockedHeader, SilaQaidDocumentCommandService.ReadManualHeader(connection, tx, identity.QaidID), headerEdits) Then Return VelratoQaidLineSaveResult.Failure("", "", "HEADER_VERIFY")
                     committed = True
                     tx.Commit()
-                    Return SilaQaidLineSaveResult.Success(identity.QaidID, Nothing)
+                    Return VelratoQaidLineSaveResult.Success(identity.QaidID, Nothing)
                 End Using
             End Using
         Catch ex As Exception
@@ -295,11 +295,11 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
                 Next
             End If
             SilaFailureDiagnostics.Capture(ex, "SilaQaidLineSqlWriter.SaveLineOrder", "", Nothing)
-            Return SilaQaidLineSaveResult.Failure("", "", If(committed, "COMMIT_OUTCOME_UNKNOWN", SilaQaidSqlFailureCode.FromException(ex)))
+            Return VelratoQaidLineSaveResult.Failure("", "", If(committed, "COMMIT_OUTCOME_UNKNOWN", SilaQaidSqlFailureCode.FromException(ex)))
         End Try
     End Function
 
-    Friend Shared Function CreateSaveCommand(connection As SqlConnection, transaction As SqlTransaction, draft As SilaQaidLineDraft) As SqlCommand
+    Friend Shared Function CreateSaveCommand(connection As SqlConnection, transaction As SqlTransaction, draft As VelratoQaidLineDraft) As SqlCommand
         If connection Is Nothing Then Throw New ArgumentNullException(NameOf(connection))
         If draft Is Nothing Then Throw New ArgumentNullException(NameOf(draft))
         Dim command = New SqlCommand()
@@ -358,7 +358,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
     ''' This compares the stored fields with the values that were written. Display names are
     ''' ignored.
     ''' </summary>
-    Friend Shared Function PersistedMatches(expected As SilaQaidLineDraft, actual As SilaQaidLineDraft) As Boolean
+    Friend Shared Function PersistedMatches(expected As VelratoQaidLineDraft, actual As VelratoQaidLineDraft) As Boolean
         If expected Is Nothing OrElse actual Is Nothing Then Return False
         Return expected.IDNumber = actual.IDNumber AndAlso
             expected.SilaLineOrder = actual.SilaLineOrder AndAlso
@@ -413,7 +413,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
         Return ""
     End Function
 
-    Friend Shared Function ValidateReferences(connection As SqlConnection, transaction As SqlTransaction, draft As SilaQaidLineDraft, Optional ByRef focusField As String = "") As String
+    Friend Shared Function ValidateReferences(connection As SqlConnection, transaction As SqlTransaction, draft As VelratoQaidLineDraft, Optional ByRef focusField As String = "") As String
         ' focusField is set before each check so that a failure names the field to return to.
         ' It is cleared only when every check passes.
         focusField = "TreeName"
@@ -465,7 +465,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
         Return ""
     End Function
 
-    Friend Shared Function ReadPersistedLine(connection As SqlConnection, transaction As SqlTransaction, qaidID As Long, idNumber As Long) As SilaQaidLineDraft
+    Friend Shared Function ReadPersistedLine(connection As SqlConnection, transaction As SqlTransaction, qaidID As Long, idNumber As Long) As VelratoQaidLineDraft
         Using command = New SqlCommand(OrderedSelectSql(connection, transaction) & " WHERE a.QaidID=@QaidID AND a.IDNumber=@IDNumber", connection, transaction)
             command.Parameters.Add("@QaidID", SqlDbType.BigInt).Value = qaidID
             command.Parameters.Add("@IDNumber", SqlDbType.BigInt).Value = idNumber
@@ -493,7 +493,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
 
     Public Shared Property PartyLeafResolver As Func(Of SqlConnection, SqlTransaction, Long, Long, Long)
 
-    Friend Shared Function ResolvePendingParty(connection As SqlConnection, transaction As SqlTransaction, line As SilaQaidLineDraft) As String
+    Friend Shared Function ResolvePendingParty(connection As SqlConnection, transaction As SqlTransaction, line As VelratoQaidLineDraft) As String
         If line Is Nothing Then Return ""
         ' Choosing a control account requires a party. A party without a control account is
         ' also rejected.
@@ -564,7 +564,7 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
             "ISNULL((SELECT TOP(1) CurrName FROM TblCurrency WHERE CurrID=a.CurrID),'') CurrName FROM TblQaid a"
     End Function
 
-    Friend Shared Function FromLoadedRow(row As DataRow) As SilaQaidLineDraft
+    Friend Shared Function FromLoadedRow(row As DataRow) As VelratoQaidLineDraft
         If row Is Nothing OrElse row.RowState = DataRowState.Deleted Then Throw New ArgumentException("One loaded row required.")
         ' The row is copied into a one-row clone of its table so that it can be read through
         ' MapPersistedLine.
@@ -582,8 +582,8 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
         End Using
     End Function
 
-    Private Shared Function MapPersistedLine(reader As IDataRecord) As SilaQaidLineDraft
-        Dim draft = New SilaQaidLineDraft With {
+    Private Shared Function MapPersistedLine(reader As IDataRecord) As VelratoQaidLineDraft
+        Dim draft = New VelratoQaidLineDraft With {
             .IDNumber = ToLong(reader("IDNumber")),
             .SilaLineOrder = OptionalIdentity(reader, "SilaLineOrder"),
             .QaidID = ToLong(reader("QaidID")),
@@ -650,8 +650,8 @@ Friend NotInheritable Class SilaQaidLineSqlWriter
     ''' The result has the saved field values of the source with the identity returned by the
     ''' database, so an inserted line can be compared with its stored row.
     ''' </summary>
-    Private Shared Function WithIdentity(source As SilaQaidLineDraft, idNumber As Long) As SilaQaidLineDraft
-        Dim draft = New SilaQaidLineDraft()
+    Private Shared Function WithIdentity(source As VelratoQaidLineDraft, idNumber As Long) As VelratoQaidLineDraft
+        Dim draft = New VelratoQaidLineDraft()
         draft.CopyPersistedValues(source)
         draft.IDNumber = idNumber
         Return draft

@@ -21,9 +21,9 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
     ''' </summary>
     Private _nativeSaveKnownCommitted As Boolean
 
-    Private ReadOnly _settings As SilaQaidImportSettings
+    Private ReadOnly _settings As VelratoQaidImportSettings
     Public Const AmountSideGroup As String = "المبلغ والطرف"
-    Private ReadOnly _columns As IList(Of SilaImportColumnDefinition)
+    Private ReadOnly _columns As IList(Of VelratoImportColumnDefinition)
 
     ''' <summary>
     ''' Zero until a save commits. After that it holds the last entry written, or the entry that was
@@ -31,35 +31,35 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
     ''' </summary>
     Public Property LastQaidID As Long
 
-    Private Shared Function BuildColumns(subLedger As Boolean) As IList(Of SilaImportColumnDefinition)
-        Dim columns As New List(Of SilaImportColumnDefinition) From {
-            New SilaImportColumnDefinition("EntryRef", "رقم القيد", SilaImportColumnType.Text, False, "المرجع", "رقم المرجع", "Entry", "Ref", "Reference") With {.Width = 90},
-            New SilaImportColumnDefinition("EntryDate", "التاريخ", SilaImportColumnType.Date, False, "تاريخ القيد", "Date") With {.Width = 100},
-            New SilaImportColumnDefinition("ParentAccount", If(subLedger, "الحساب الإجمالي", "الحساب الرئيسي"), SilaImportColumnType.Text, False,
+    Private Shared Function BuildColumns(subLedger As Boolean) As IList(Of VelratoImportColumnDefinition)
+        Dim columns As New List(Of VelratoImportColumnDefinition) From {
+            New VelratoImportColumnDefinition("EntryRef", "رقم القيد", SilaImportColumnType.Text, False, "المرجع", "رقم المرجع", "Entry", "Ref", "Reference") With {.Width = 90},
+            New VelratoImportColumnDefinition("EntryDate", "التاريخ", SilaImportColumnType.Date, False, "تاريخ القيد", "Date") With {.Width = 100},
+            New VelratoImportColumnDefinition("ParentAccount", If(subLedger, "الحساب الإجمالي", "الحساب الرئيسي"), SilaImportColumnType.Text, False,
                                            "الحساب الرئيسي", "الحساب الأب", "الحساب الإجمالي", "الأستاذ", "اسم الأستاذ", "الحساب العام", "Parent Account", "Control Account") With {
                 .Width = 180, .Lookup = "ParentAccount"},
-            New SilaImportColumnDefinition("Account", "الحساب", SilaImportColumnType.Text, False,
+            New VelratoImportColumnDefinition("Account", "الحساب", SilaImportColumnType.Text, False,
                                            "رقم الحساب", "كود الحساب", "Account", "Account No", "Account Number") With {.Width = 160, .Lookup = "Account"},
-            New SilaImportColumnDefinition("AccountName", If(subLedger, "اسم الحساب التحليلي", "اسم الحساب"), SilaImportColumnType.Text, False,
+            New VelratoImportColumnDefinition("AccountName", If(subLedger, "اسم الحساب التحليلي", "اسم الحساب"), SilaImportColumnType.Text, False,
                                            "اسم الحساب", "الحساب التحليلي", "اسم الحساب التحليلي", "اسم العميل", "اسم المورد", "Account Name") With {
                 .Width = 180, .Lookup = "Account"},
-            New SilaImportColumnDefinition("Debit", "مدين", SilaImportColumnType.Decimal, False, "منه", "Debit", "Dr") With {.SummarySum = True},
-            New SilaImportColumnDefinition("Credit", "دائن", SilaImportColumnType.Decimal, False, "له", "Credit", "Cr") With {.SummarySum = True},
-            New SilaImportColumnDefinition("Note", "البيان", SilaImportColumnType.Text, False, "الشرح", "ملاحظات", "Description") With {.Width = 220},
-            New SilaImportColumnDefinition("CostCenter", "مركز التكلفة", SilaImportColumnType.Text, False, "Cost Center", "TreeCost") With {.Lookup = "CostCenter"},
-            New SilaImportColumnDefinition("Project", "المشروع", SilaImportColumnType.Text, False, "Project") With {.Lookup = "Project"},
-            New SilaImportColumnDefinition("ProjectItem", "بند المشروع", SilaImportColumnType.Text, False, "البند", "Project Item") With {.Lookup = "ProjectItem"},
-            New SilaImportColumnDefinition("CurrName", "العملة", SilaImportColumnType.Text, False, "Currency") With {.Width = 90, .Lookup = "Currency"},
-            New SilaImportColumnDefinition("CurrSarf", "سعر الصرف", SilaImportColumnType.Decimal, False, "Rate", "Exchange Rate") With {.Width = 90},
-            New SilaImportColumnDefinition("WorkOrder", "أمر العمل", SilaImportColumnType.Text, False, "Work Order"),
-            New SilaImportColumnDefinition("EntryNote", "بيان القيد", SilaImportColumnType.Text, False, "شرح القيد") With {.Width = 180},
-            New SilaImportColumnDefinition("Amount", "المبلغ", SilaImportColumnType.Decimal, False, "القيمة", "Amount") With {.SummarySum = True, .OptionalGroup = AmountSideGroup},
-            New SilaImportColumnDefinition("Side", "الطرف", SilaImportColumnType.Text, False, "مدين/دائن", "Side") With {.Width = 80, .OptionalGroup = AmountSideGroup}}
-        columns.Add(SilaImportColumnDefinition.IgnoredColumn("RowSerial", "ت.م", "م", "#", "Seq"))
+            New VelratoImportColumnDefinition("Debit", "مدين", SilaImportColumnType.Decimal, False, "منه", "Debit", "Dr") With {.SummarySum = True},
+            New VelratoImportColumnDefinition("Credit", "دائن", SilaImportColumnType.Decimal, False, "له", "Credit", "Cr") With {.SummarySum = True},
+            New VelratoImportColumnDefinition("Note", "البيان", SilaImportColumnType.Text, False, "الشرح", "ملاحظات", "Description") With {.Width = 220},
+            New VelratoImportColumnDefinition("CostCenter", "مركز التكلفة", SilaImportColumnType.Text, False, "Cost Center", "TreeCost") With {.Lookup = "CostCenter"},
+            New VelratoImportColumnDefinition("Project", "المشروع", SilaImportColumnType.Text, False, "Project") With {.Lookup = "Project"},
+            New VelratoImportColumnDefinition("ProjectItem", "بند المشروع", SilaImportColumnType.Text, False, "البند", "Project Item") With {.Lookup = "ProjectItem"},
+            New VelratoImportColumnDefinition("CurrName", "العملة", SilaImportColumnType.Text, False, "Currency") With {.Width = 90, .Lookup = "Currency"},
+            New VelratoImportColumnDefinition("CurrSarf", "سعر الصرف", SilaImportColumnType.Decimal, False, "Rate", "Exchange Rate") With {.Width = 90},
+            New VelratoImportColumnDefinition("WorkOrder", "أمر العمل", SilaImportColumnType.Text, False, "Work Order"),
+            New VelratoImportColumnDefinition("EntryNote", "بيان القيد", SilaImportColumnType.Text, False, "شرح القيد") With {.Width = 180},
+            New VelratoImportColumnDefinition("Amount", "المبلغ", SilaImportColumnType.Decimal, False, "القيمة", "Amount") With {.SummarySum = True, .OptionalGroup = AmountSideGroup},
+            New VelratoImportColumnDefinition("Side", "الطرف", SilaImportColumnType.Text, False, "مدين/دائن", "Side") With {.Width = 80, .OptionalGroup = AmountSideGroup}}
+        columns.Add(VelratoImportColumnDefinition.IgnoredColumn("RowSerial", "ت.م", "م", "#", "Seq"))
         Return columns
     End Function
 
-    Public Sub New(settings As SilaQaidImportSettings)
+    Public Sub New(settings As VelratoQaidImportSettings)
         If settings Is Nothing Then Throw New ArgumentNullException("settings")
         ' Capture only immutable values used by validation and save.
         _settings = CaptureSettings(settings)
@@ -78,7 +78,7 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
         End Get
     End Property
 
-    Public Overrides ReadOnly Property Columns As IList(Of SilaImportColumnDefinition)
+    Public Overrides ReadOnly Property Columns As IList(Of VelratoImportColumnDefinition)
         Get
             Return _columns
         End Get
@@ -120,7 +120,7 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
         Return True
     End Function
 
-    Public Overrides Sub ValidateRow(row As SilaImportRow, context As SilaImportHostContext)
+    Public Overrides Sub ValidateRow(row As SilaImportRow, context As VelratoImportHostContext)
         MyBase.ValidateRow(row, context)
         If Not row.HasValue("Account") AndAlso Not row.HasValue("AccountName") Then
             row.AddError("Account", "حدد الحساب برقمه أو اسمه.")
@@ -155,15 +155,15 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
         Return SilaImportTextNormalizer.KeyOf(row.GetText("EntryRef"))
     End Function
 
-    Public Overrides Function ResolveLookups(rows As IList(Of SilaImportRow), context As SilaImportHostContext) As SilaImportLookupPreview
+    Public Overrides Function ResolveLookups(rows As IList(Of SilaImportRow), context As VelratoImportHostContext) As SilaImportLookupPreview
         Dim preview As New SilaImportLookupPreview()
         ' Reads run with no transaction, so the results reflect the chart at preview time. Save
         ' resolves new accounts again inside its own transaction.
         Using connection As New SqlConnection(context.ConnectionString)
             connection.Open()
             Dim transaction As SqlTransaction = Nothing
-            Dim lookup = SilaImportAccountLookup.Load(connection, transaction)
-            Dim references As New SilaImportDocumentReferences(connection, transaction)
+            Dim lookup = VelratoImportAccountLookup.Load(connection, transaction)
+            Dim references As New VelratoImportDocumentReferences(connection, transaction)
             Dim parentProblems As New Dictionary(Of Long, String)()
             Dim pending As New Dictionary(Of String, SilaImportNewValue)(StringComparer.Ordinal)
             For Each row In rows
@@ -200,10 +200,10 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
     ''' Returns a proposal only when a new account should be created. It returns Nothing both when
     ''' an existing leaf was matched, in which case TreeID is set, and when the row got an error.
     ''' </summary>
-    Private Function ResolveAccount(row As SilaImportRow, lookup As SilaImportAccountLookup,
+    Private Function ResolveAccount(row As SilaImportRow, lookup As VelratoImportAccountLookup,
                                     connection As SqlConnection, transaction As SqlTransaction,
-                                    context As SilaImportHostContext,
-                                    parentProblems As Dictionary(Of Long, String)) As SilaImportAccountProposal
+                                    context As VelratoImportHostContext,
+                                    parentProblems As Dictionary(Of Long, String)) As VelratoImportAccountProposal
         Dim accountField = If(row.HasValue("Account"), "Account", "AccountName")
         Dim scope As SilaImportAccountInfo = Nothing
         If row.HasValue("ParentAccount") Then
@@ -263,14 +263,14 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
         ' Cached for this pass, so each parent is queried once no matter how many rows propose
         ' accounts under it.
         If Not parentProblems.TryGetValue(parentNode.TreeID, parentProblem) Then
-            parentProblem = SilaImportAccountLookup.ParentProblem(connection, transaction, parentNode.TreeID)
+            parentProblem = VelratoImportAccountLookup.ParentProblem(connection, transaction, parentNode.TreeID)
             parentProblems.Add(parentNode.TreeID, parentProblem)
         End If
         If parentProblem <> "" Then
             row.AddError(If(row.HasValue("ParentAccount"), "ParentAccount", accountField), parentProblem & " (" & parentNode.Display & ")")
             Return Nothing
         End If
-        If Not SilaImportAccountLookup.CanCreate(lookup.PermissionFor(parentNode.TreeID, context), context) Then
+        If Not VelratoImportAccountLookup.CanCreate(lookup.PermissionFor(parentNode.TreeID, context), context) Then
             row.AddError(accountField, "لا تملك صلاحية إضافة حساب تحت «" & parentNode.Display & "».")
             Return Nothing
         End If
@@ -286,12 +286,12 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
                        If(resolution.TypedNumber <> "" AndAlso useNumber = "", " (الرقم المكتوب لا يصلح تحته فسيُحسب تلقائيًا)", ""))
         ' The key is built from the parent and the typed name, so the same name under the same
         ' parent yields one account.
-        Return New SilaImportAccountProposal() With {.Key = SilaImportAccountLookup.ProposalKey(parentNode.TreeID, resolution.TypedName),
+        Return New VelratoImportAccountProposal() With {.Key = VelratoImportAccountLookup.ProposalKey(parentNode.TreeID, resolution.TypedName),
                                                      .Name = resolution.TypedName, .TypedNumber = useNumber, .ParentID = parentNode.TreeID}
     End Function
 
     Private Sub ResolveReferences(row As SilaImportRow,
-                                  refs As SilaImportDocumentReferences)
+                                  refs As VelratoImportDocumentReferences)
         ' Stays 0 when no validation context was supplied.
         Dim defaultCurrencyID = 0L
         If _settings.ValidationContext IsNot Nothing Then defaultCurrencyID = _settings.ValidationContext.DefaultCurrencyID
@@ -379,13 +379,13 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
     ''' The result of SidedAmounts is not checked here; rows that reach this point have passed
     ''' ValidateRow. Without EffectiveRate the rate is 1.
     ''' </summary>
-    Private Function BuildDraft(row As SilaImportRow, treeID As Long) As SilaQaidLineDraft
+    Private Function BuildDraft(row As SilaImportRow, treeID As Long) As VelratoQaidLineDraft
         Dim debit As Decimal, credit As Decimal
         SidedAmounts(row, debit, credit)
         Dim rate = 1D
         Dim rateValue As Object = Nothing
         If row.Parsed.TryGetValue("EffectiveRate", rateValue) AndAlso TypeOf rateValue Is Decimal Then rate = CDec(rateValue)
-        Return New SilaQaidLineDraft() With {
+        Return New VelratoQaidLineDraft() With {
             .TreeID = treeID, .Currma = debit, .Currda = credit,
             .CurrID = row.GetResolvedId("CurrID"), .CurrSarf = rate,
             .TreeCostID = row.GetResolvedId("TreeCostID"),
@@ -393,7 +393,7 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
             .GarmetraAmalID = row.GetResolvedId("GarmetraAmalID"), .Note = LineNote(row), .DocumentWait = 1}
     End Function
 
-    Private Sub ValidateAsJournalLine(row As SilaImportRow, lookup As SilaImportAccountLookup)
+    Private Sub ValidateAsJournalLine(row As SilaImportRow, lookup As VelratoImportAccountLookup)
         If row.HasErrors Then Return
         ' The TreeID the draft will carry at save time: a proposed account is
         ' created in the save transaction, so the parent stands in for it.
@@ -557,20 +557,20 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
     ''' <summary>Freezes validation/save rules before control handoff to a
     ''' worker thread. The host may keep a Settings object and change it
     ''' after starting a save; native work must not follow that object.</summary>
-    Private Shared Function CaptureSettings(source As SilaQaidImportSettings) As SilaQaidImportSettings
+    Private Shared Function CaptureSettings(source As VelratoQaidImportSettings) As VelratoQaidImportSettings
         If source Is Nothing Then Throw New ArgumentNullException("source")
-        Dim validation As SilaQaidLineValidationContext = Nothing
+        Dim validation As VelratoQaidLineValidationContext = Nothing
         If source.ValidationContext IsNot Nothing Then
             ' The validation context is copied as well, so later changes to the host's context do
             ' not reach validation or save.
-            validation = New SilaQaidLineValidationContext() With {
+            validation = New VelratoQaidLineValidationContext() With {
                 .DefaultCurrencyID = source.ValidationContext.DefaultCurrencyID,
                 .DefaultCurrencyName = source.ValidationContext.DefaultCurrencyName,
                 .RequireCostCenter = source.ValidationContext.RequireCostCenter,
                 .CanEdit = source.ValidationContext.CanEdit,
                 .ProjectRequiredFor = source.ValidationContext.ProjectRequiredFor}
         End If
-        Return New SilaQaidImportSettings() With {
+        Return New VelratoQaidImportSettings() With {
             .DocumentType = source.DocumentType,
             .NumberTableName = source.NumberTableName,
             .DefaultDate = source.DefaultDate,
@@ -593,12 +593,12 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
     End Function
 
     Private Shared Function CaptureNativeImportContext(
-        source As SilaImportHostContext,
-        actor As Long) As SilaImportHostContext
+        source As VelratoImportHostContext,
+        actor As Long) As VelratoImportHostContext
         If source Is Nothing OrElse source.SaveUser <> actor Then Return Nothing
         ' Account-type checks use NativeAccountTypeAllowed, the same test applied to each parent
         ' just before commit.
-        Return New SilaImportHostContext() With {
+        Return New VelratoImportHostContext() With {
             .ConnectionString = source.ConnectionString,
             .SaveUser = actor,
             .TreeNumberingMode = source.TreeNumberingMode,
@@ -625,7 +625,7 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
         Dim committed = False
         Dim publicationCommitted = False
         Dim resultQaidId = 0L
-        Dim committedCommands As New List(Of SilaJournalCommandRecordContext)()
+        Dim committedCommands As New List(Of VelratoJournalCommandRecordContext)()
         Dim committedResults As New List(Of SilaQaidBatchCommitResult)()
         ' Only rows the preview left valid or with warnings are saved; all other rows are dropped
         ' here.
@@ -655,8 +655,8 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
         Try
             Using connection As New SqlConnection(context.ConnectionString)
                 connection.Open()
-                Dim initialStored As SilaJournalCommandRecordContext = Nothing
-                Dim rechecked As SilaJournalCommandRecordContext = Nothing
+                Dim initialStored As VelratoJournalCommandRecordContext = Nothing
+                Dim rechecked As VelratoJournalCommandRecordContext = Nothing
 
                 ' This first check runs outside the transaction and records the entry state in
                 ' initialStored. The checks inside the transaction compare against it, so a change
@@ -687,8 +687,8 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
                             Return SilaImportSaveResult.Fail("تغيرت صلاحية الاستيراد أو حالة القيد؛ لم يُحفظ شيء. [" & boundaryCode & "]")
                         End If
 
-                        Dim lookup = SilaImportAccountLookup.Load(connection, transaction)
-                        Dim resolvedProposals As New List(Of SilaImportAccountProposal)()
+                        Dim lookup = VelratoImportAccountLookup.Load(connection, transaction)
+                        Dim resolvedProposals As New List(Of VelratoImportAccountProposal)()
                         Dim parentProblems As New Dictionary(Of Long, String)()
                         For Each row In rows.ToList()
                             If row.GetResolvedId("NewAccount") <> 1L Then Continue For
@@ -712,14 +712,14 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
 
                         ' Accounts are created before any line, so createdIds can map each
                         ' ProposalKey to its new TreeID for the drafts below.
-                        Dim createdIds = SilaImportAccountLookup.CreateAccounts(connection, transaction, resolvedProposals, context)
+                        Dim createdIds = VelratoImportAccountLookup.CreateAccounts(connection, transaction, resolvedProposals, context)
                         Dim savedQaids = 0
                         For Each group In groups
                             ' Cancellation throws into the Catch below, which rolls back every
                             ' entry and account of this run.
                             request.Cancellation.ThrowIfCancellationRequested()
                             Dim groupRows = group.ToList()
-                            Dim lines As New List(Of SilaQaidLineDraft)()
+                            Dim lines As New List(Of VelratoQaidLineDraft)()
                             For Each row In groupRows
                                 Dim treeID = row.GetResolvedId("TreeID")
                                 ' Rows that share one proposal key post to the same new account,
@@ -824,11 +824,11 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
                         If resolvedProposals.Count > 0 Then
                             ' Reloaded after creation, so parent eligibility and create permission
                             ' are judged on the chart as it will be committed.
-                            Dim finalLookup = SilaImportAccountLookup.Load(connection, transaction)
+                            Dim finalLookup = VelratoImportAccountLookup.Load(connection, transaction)
                             For Each preparedAccount In resolvedProposals
                                 Dim finalParent = finalLookup.ById(preparedAccount.ParentID)
                                 If finalParent Is Nothing OrElse
-                                   SilaImportAccountLookup.ParentProblem(
+                                   VelratoImportAccountLookup.ParentProblem(
                                        connection, transaction, preparedAccount.ParentID) <> "" OrElse
                                    Not NativeAccountTypeAllowed(
                                        finalLookup.PermissionFor(preparedAccount.ParentID, context)) Then

@@ -6,7 +6,7 @@ Friend NotInheritable Class SilaQaidSaveFeedback
     ''' MessageFor returns "" for these codes, so this helper and that method must list the same
     ''' codes.
     ''' </summary>
-    Public Shared Function IsHandledElsewhere(result As SilaQaidLineSaveResult) As Boolean
+    Public Shared Function IsHandledElsewhere(result As VelratoQaidLineSaveResult) As Boolean
         Return result IsNot Nothing AndAlso
             (result.ErrorCode = "BUSY" OrElse
              result.ErrorCode = "SHIFT_GUARD" OrElse
@@ -17,7 +17,7 @@ Friend NotInheritable Class SilaQaidSaveFeedback
     ''' An empty string means show nothing. This covers no result, None status, Saved status and the
     ''' handled codes.
     ''' </summary>
-    Public Shared Function MessageFor(result As SilaQaidLineSaveResult) As String
+    Public Shared Function MessageFor(result As VelratoQaidLineSaveResult) As String
         If result Is Nothing OrElse result.Status = SilaQaidLineSaveStatus.None OrElse
            result.Status = SilaQaidLineSaveStatus.Saved Then Return ""
         If IsHandledElsewhere(result) Then Return ""

@@ -71,7 +71,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         NormalizeEntity(plan.Entities.CostCenter, "cost_center")
         NormalizeEntity(plan.Entities.Barcode, "barcode")
 
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
         For Each filterItem In plan.Filters
             If filterItem Is Nothing Then Continue For
             filterItem.Field = If(filterItem.Field, "").Trim().ToLowerInvariant()
@@ -83,7 +83,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         If plan.RequestedFields Is Nothing Then plan.RequestedFields = New List(Of String)()
         NormalizeStringList(plan.RequestedFields)
 
-        If plan.DateRange Is Nothing Then plan.DateRange = New SilaPlanDateRange()
+        If plan.DateRange Is Nothing Then plan.DateRange = New VelratoPlanDateRange()
         plan.DateRange.Kind = NormalizeValue(plan.DateRange.Kind, "none").ToLowerInvariant()
         plan.DateRange.From = If(plan.DateRange.From, "").Trim()
         plan.DateRange.To = If(plan.DateRange.To, "").Trim()
@@ -95,7 +95,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
            SilaCanonicalTerms.ContainsAny(plan.UserText, {"حسب العميل", "لكل عميل", "بالعميل", "للعملاء"}) Then
             plan.GroupBy.Add("customer")
         End If
-        If plan.Sort Is Nothing Then plan.Sort = New List(Of SilaPlanSort)()
+        If plan.Sort Is Nothing Then plan.Sort = New List(Of VelratoPlanSort)()
         For Each sortItem In plan.Sort
             If sortItem Is Nothing Then Continue For
             sortItem.Field = If(sortItem.Field, "").Trim().ToLowerInvariant()
@@ -105,7 +105,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         If plan.NeedsResolution Is Nothing Then plan.NeedsResolution = New List(Of String)()
         NormalizeStringList(plan.NeedsResolution)
 
-        If plan.Ambiguities Is Nothing Then plan.Ambiguities = New List(Of SilaPlanAmbiguity)()
+        If plan.Ambiguities Is Nothing Then plan.Ambiguities = New List(Of VelratoPlanAmbiguity)()
         If String.IsNullOrWhiteSpace(plan.FollowupMode) Then plan.FollowupMode = "none"
 
         ApplyReportParameterExtraction(plan, logContext)
@@ -314,7 +314,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             EnsureFilter(plan, "work_order_id", "=", workOrderMatch.Groups(1).Value)
         End If
 
-        Dim currencyFilter As SilaPlanFilter = Nothing
+        Dim currencyFilter As VelratoPlanFilter = Nothing
         If SilaSemanticParser.TryDetectStatementCurrencyFilter(plan.UserText, currencyFilter) AndAlso currencyFilter IsNot Nothing Then
             EnsureFilter(plan, currencyFilter.Field, If(currencyFilter.Operator, "="), currencyFilter.Value, currencyFilter.ValueTo)
         End If
@@ -327,7 +327,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         plan.Entities.EnsureDefaults()
 
         If plan.Entities.Account Is Nothing Then
-            plan.Entities.Account = New SilaEntityRef("account")
+            plan.Entities.Account = New VelratoEntityRef("account")
         End If
 
         If plan.Entities.Account.HasUserValue() Then
@@ -558,7 +558,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
             If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
             plan.Entities.EnsureDefaults()
-            If plan.Entities.Item Is Nothing Then plan.Entities.Item = New SilaEntityRef("item")
+            If plan.Entities.Item Is Nothing Then plan.Entities.Item = New VelratoEntityRef("item")
 
             plan.Entities.Item.EntityType = "item"
             plan.Entities.Item.Text = parsedId.ToString(CultureInfo.InvariantCulture)
@@ -610,7 +610,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         If plan.Entities.Barcode IsNot Nothing AndAlso plan.Entities.Barcode.HasUserValue() Then
             Dim barcodeCandidate = FirstEntityValue(plan.Entities.Barcode)
             If barcodeCandidate <> "" AndAlso Not SilaBusinessRules.IsLikelyBarcodeValue(barcodeCandidate) Then
-                If plan.Entities.Item Is Nothing Then plan.Entities.Item = New SilaEntityRef("item")
+                If plan.Entities.Item Is Nothing Then plan.Entities.Item = New VelratoEntityRef("item")
                 If Not plan.Entities.Item.HasUserValue() Then
                     plan.Entities.Item.Text = barcodeCandidate
                 End If
@@ -622,7 +622,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
                                             String.Equals(If(plan.Action, ""), "movement", StringComparison.OrdinalIgnoreCase)) AndAlso
                                            SilaBusinessRules.ContainsItemMovementEntityCue(plan.UserText)
 
-        If plan.Entities.Item Is Nothing Then plan.Entities.Item = New SilaEntityRef("item")
+        If plan.Entities.Item Is Nothing Then plan.Entities.Item = New VelratoEntityRef("item")
         If Not plan.Entities.Item.HasUserValue() Then
             If hasExplicitBroadInventoryUniverse AndAlso Not requiresExplicitMovementItem Then
                 ' Do not turn "stock report of items" into an exact item filter.
@@ -634,7 +634,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             End If
         End If
 
-        If plan.Entities.Barcode Is Nothing Then plan.Entities.Barcode = New SilaEntityRef("barcode")
+        If plan.Entities.Barcode Is Nothing Then plan.Entities.Barcode = New VelratoEntityRef("barcode")
         If Not plan.Entities.Barcode.HasUserValue() Then
             Dim barcodeCandidate = SilaCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, BarcodeKeywords)
             If barcodeCandidate <> "" AndAlso SilaBusinessRules.IsLikelyBarcodeValue(barcodeCandidate) Then
@@ -646,7 +646,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     Private Shared Sub NormalizeStoreCandidate(plan As SilaQueryPlan, logContext As SilaAiLogContext)
         If plan Is Nothing Then Return
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
-        If plan.Entities.Store Is Nothing Then plan.Entities.Store = New SilaEntityRef("store")
+        If plan.Entities.Store Is Nothing Then plan.Entities.Store = New VelratoEntityRef("store")
         If plan.Entities.Store.HasUserValue() Then Return
 
         Dim storeCandidate = CleanMovementEntityText(
@@ -716,7 +716,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
         plan.Entities.EnsureDefaults()
-        If plan.Entities.Account Is Nothing Then plan.Entities.Account = New SilaEntityRef("account")
+        If plan.Entities.Account Is Nothing Then plan.Entities.Account = New VelratoEntityRef("account")
 
         If Not plan.Entities.Account.HasUserValue() Then
             Dim accountText = ExtractInventoryMovementAccountText(plan.UserText)
@@ -796,7 +796,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
     Private Shared Sub EnsureItemListFilters(plan As SilaQueryPlan, logContext As SilaAiLogContext)
         If plan Is Nothing Then Return
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
 
         Dim appliedFilters As New List(Of Dictionary(Of String, Object))
 
@@ -856,13 +856,13 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
     Private Shared Sub EnsureItemListSorting(plan As SilaQueryPlan)
         If plan Is Nothing Then Return
-        If plan.Sort Is Nothing Then plan.Sort = New List(Of SilaPlanSort)()
+        If plan.Sort Is Nothing Then plan.Sort = New List(Of VelratoPlanSort)()
 
         If SilaBusinessRules.IsInventoryAnalyticsMeasure(plan.Measure) Then
             EnsureInventoryAnalyticsSorting(plan)
         ElseIf plan.Action = "ranking" OrElse HasItemRankingSortIntent(plan.UserText) Then
             If Not HasSort(plan, "item_balance") Then
-                plan.Sort.Add(New SilaPlanSort() With {
+                plan.Sort.Add(New VelratoPlanSort() With {
                     .Field = "item_balance",
                     .Direction = "desc"
                 })
@@ -872,32 +872,32 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             End If
         Else
             If plan.Sort.Count = 0 Then
-                plan.Sort.Add(New SilaPlanSort() With {.Field = "item_name", .Direction = "asc"})
+                plan.Sort.Add(New VelratoPlanSort() With {.Field = "item_name", .Direction = "asc"})
             End If
         End If
     End Sub
 
     Private Shared Sub EnsureInventoryAnalyticsSorting(plan As SilaQueryPlan)
         If plan Is Nothing Then Return
-        If plan.Sort Is Nothing Then plan.Sort = New List(Of SilaPlanSort)()
+        If plan.Sort Is Nothing Then plan.Sort = New List(Of VelratoPlanSort)()
         If plan.Sort.Count > 0 Then Return
 
         Dim measure = (If(plan.Measure, "")).Trim().ToLowerInvariant()
         Select Case measure
             Case "least_sold_items"
-                plan.Sort.Add(New SilaPlanSort() With {.Field = "sold_qty", .Direction = "asc"})
+                plan.Sort.Add(New VelratoPlanSort() With {.Field = "sold_qty", .Direction = "asc"})
             Case "most_sold_items"
-                plan.Sort.Add(New SilaPlanSort() With {.Field = "sold_qty", .Direction = "desc"})
+                plan.Sort.Add(New VelratoPlanSort() With {.Field = "sold_qty", .Direction = "desc"})
             Case "item_profitability"
                 Dim normalizedText = SilaCanonicalTerms.NormalizeArabic(If(plan.UserText, "")).ToLowerInvariant()
                 Dim direction = If(SilaCanonicalTerms.ContainsAny(normalizedText, {
                                       "الأقل ربحا", "الاقل ربحا", "أقل ربحا", "اقل ربحا"
                                   }), "asc", "desc")
-                plan.Sort.Add(New SilaPlanSort() With {.Field = "profit_value", .Direction = direction})
+                plan.Sort.Add(New VelratoPlanSort() With {.Field = "profit_value", .Direction = direction})
             Case "low_stock_items", "out_of_stock_items"
-                plan.Sort.Add(New SilaPlanSort() With {.Field = "item_balance", .Direction = "asc"})
+                plan.Sort.Add(New VelratoPlanSort() With {.Field = "item_balance", .Direction = "asc"})
             Case Else
-                plan.Sort.Add(New SilaPlanSort() With {.Field = "sold_qty", .Direction = "asc"})
+                plan.Sort.Add(New VelratoPlanSort() With {.Field = "sold_qty", .Direction = "asc"})
         End Select
     End Sub
 
@@ -947,7 +947,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
     Private Shared Function EnsureFilter(plan As SilaQueryPlan, fieldName As String, operatorValue As String, value As String, Optional valueTo As String = "") As Boolean
         If plan Is Nothing Then Return False
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
 
         For Each filterItem In plan.Filters
             If filterItem Is Nothing Then Continue For
@@ -956,7 +956,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             End If
         Next
 
-        plan.Filters.Add(New SilaPlanFilter() With {
+        plan.Filters.Add(New VelratoPlanFilter() With {
             .Field = fieldName,
             .Operator = operatorValue,
             .Value = value,
@@ -993,8 +993,8 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         End Select
     End Sub
 
-    Private Shared Function DetectItemTextFilters(userText As String) As List(Of SilaPlanFilter)
-        Dim filters As New List(Of SilaPlanFilter)()
+    Private Shared Function DetectItemTextFilters(userText As String) As List(Of VelratoPlanFilter)
+        Dim filters As New List(Of VelratoPlanFilter)()
         Dim source = SilaCanonicalTerms.NormalizeDigitsToWestern(If(userText, "")).Trim()
         If source = "" Then Return filters
 
@@ -1024,7 +1024,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
     Private Shared Function ShouldSkipInventoryAnalyticsItemNameFilter(
         plan As SilaQueryPlan,
-        filterItem As SilaPlanFilter,
+        filterItem As VelratoPlanFilter,
         logContext As SilaAiLogContext) As Boolean
         If plan Is Nothing OrElse filterItem Is Nothing Then Return False
         If Not SilaBusinessRules.IsInventoryAnalyticsMeasure(plan.Measure) Then Return False
@@ -1049,8 +1049,8 @@ Public NotInheritable Class SilaQueryPlanNormalizer
     End Function
 
     Private Shared Function IsItemNameFallbackActuallyFieldClause(
-        itemNameFilter As SilaPlanFilter,
-        ParamArray fieldFilters As SilaPlanFilter()) As Boolean
+        itemNameFilter As VelratoPlanFilter,
+        ParamArray fieldFilters As VelratoPlanFilter()) As Boolean
         If itemNameFilter Is Nothing Then Return False
 
         Dim itemNameValue = (If(itemNameFilter.Value, "")).Trim()
@@ -1071,7 +1071,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         Return False
     End Function
 
-    Private Shared Function ExtractItemNameTextFilter(source As String) As SilaPlanFilter
+    Private Shared Function ExtractItemNameTextFilter(source As String) As VelratoPlanFilter
         Dim operatorPatterns As New List(Of KeyValuePair(Of String, String)) From {
             New KeyValuePair(Of String, String)("(?:لا\s+تحتوي|لا\s+تحتوى|لا\s+يحتوي|not\s+contains|does\s+not\s+contain)", "not_contains"),
             New KeyValuePair(Of String, String)("(?:تحتوي|تحتوى|يحتوي|contains|فيه|فيها)", "contains"),
@@ -1088,7 +1088,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             If match.Success Then
                 Dim itemNameValue = CleanItemTextFilterValue(match.Groups(1).Value)
                 If itemNameValue <> "" Then
-                    Return New SilaPlanFilter() With {
+                    Return New VelratoPlanFilter() With {
                         .Field = "item_name",
                         .Operator = operatorPattern.Value,
                         .Value = itemNameValue
@@ -1099,7 +1099,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
         Dim containsValue = ExtractItemNameContainsValue(source)
         If containsValue <> "" Then
-            Return New SilaPlanFilter() With {
+            Return New VelratoPlanFilter() With {
                 .Field = "item_name",
                 .Operator = "contains",
                 .Value = containsValue
@@ -1109,7 +1109,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         Return Nothing
     End Function
 
-    Private Shared Function ExtractTextFieldFilter(source As String, fieldPattern As String, fieldName As String, defaultOperator As String) As SilaPlanFilter
+    Private Shared Function ExtractTextFieldFilter(source As String, fieldPattern As String, fieldName As String, defaultOperator As String) As VelratoPlanFilter
         Dim operatorPatterns As New List(Of KeyValuePair(Of String, String)) From {
             New KeyValuePair(Of String, String)("(?:لا\s+تحتوي|لا\s+تحتوى|لا\s+يحتوي|not\s+contains|does\s+not\s+contain)\s*(?:على)?", "not_contains"),
             New KeyValuePair(Of String, String)("(?:تحتوي|تحتوى|يحتوي|contains|فيه|فيها)\s*(?:على)?", "contains"),
@@ -1125,7 +1125,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             If match.Success Then
                 Dim fieldValue = CleanItemTextFilterValue(match.Groups(1).Value)
                 If fieldValue <> "" Then
-                    Return New SilaPlanFilter() With {
+                    Return New VelratoPlanFilter() With {
                         .Field = fieldName,
                         .Operator = operatorPattern.Value,
                         .Value = fieldValue
@@ -1136,7 +1136,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
         Dim fallbackValue = ExtractTextFieldValue(source, fieldPattern)
         If fallbackValue <> "" Then
-            Return New SilaPlanFilter() With {
+            Return New VelratoPlanFilter() With {
                 .Field = fieldName,
                 .Operator = defaultOperator,
                 .Value = fallbackValue
@@ -1264,7 +1264,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         Next
     End Sub
 
-    Private Shared Sub ClearEntityIfUnresolved(entityRef As SilaEntityRef)
+    Private Shared Sub ClearEntityIfUnresolved(entityRef As VelratoEntityRef)
         If entityRef Is Nothing OrElse entityRef.Resolved Then Return
         entityRef.Text = ""
         entityRef.Name = ""
@@ -1273,11 +1273,11 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         entityRef.MatchMode = ""
     End Sub
 
-    Private Shared Function IsResolvedEntityLocked(entityRef As SilaEntityRef) As Boolean
+    Private Shared Function IsResolvedEntityLocked(entityRef As VelratoEntityRef) As Boolean
         Return entityRef IsNot Nothing AndAlso entityRef.Id.HasValue AndAlso entityRef.Id.Value > 0 AndAlso entityRef.Resolved
     End Function
 
-    Private Shared Function FirstEntityValue(entityRef As SilaEntityRef) As String
+    Private Shared Function FirstEntityValue(entityRef As VelratoEntityRef) As String
         If entityRef Is Nothing Then Return ""
         If Not String.IsNullOrWhiteSpace(entityRef.Text) Then Return entityRef.Text.Trim()
         If Not String.IsNullOrWhiteSpace(entityRef.Name) Then Return entityRef.Name.Trim()
@@ -1290,7 +1290,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
         plan.Entities.EnsureDefaults()
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
         If plan.NeedsResolution Is Nothing Then plan.NeedsResolution = New List(Of String)()
 
         Dim costCenterText = ""
@@ -1302,7 +1302,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
         If costCenterText <> "" Then
             If plan.Entities.CostCenter Is Nothing Then
-                plan.Entities.CostCenter = New SilaEntityRef("cost_center")
+                plan.Entities.CostCenter = New VelratoEntityRef("cost_center")
             End If
             plan.Entities.CostCenter.EntityType = "cost_center"
             plan.Entities.CostCenter.Text = costCenterText
@@ -1381,7 +1381,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
         Return normalizedValue
     End Function
 
-    Private Shared Sub NormalizeEntity(entityRef As SilaEntityRef, entityType As String)
+    Private Shared Sub NormalizeEntity(entityRef As VelratoEntityRef, entityType As String)
         If entityRef Is Nothing Then Return
         entityRef.EntityType = entityType
         entityRef.Text = If(entityRef.Text, "").Trim()
@@ -1429,7 +1429,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
         plan.Entities.EnsureDefaults()
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
         If plan.RequestedFields Is Nothing Then plan.RequestedFields = New List(Of String)()
         If plan.NeedsResolution Is Nothing Then plan.NeedsResolution = New List(Of String)()
 
@@ -1581,7 +1581,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
         plan.Entities.EnsureDefaults()
-        If plan.Entities.Account Is Nothing Then plan.Entities.Account = New SilaEntityRef("account")
+        If plan.Entities.Account Is Nothing Then plan.Entities.Account = New VelratoEntityRef("account")
 
         If plan.Entities.Account.HasUserValue() AndAlso Not IsResolvedEntityLocked(plan.Entities.Account) Then
             Dim currentAccountText = FirstEntityValue(plan.Entities.Account)
@@ -1669,7 +1669,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
         plan.Entities.EnsureDefaults()
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
         If plan.RequestedFields Is Nothing Then plan.RequestedFields = New List(Of String)()
         If plan.NeedsResolution Is Nothing Then plan.NeedsResolution = New List(Of String)()
 
@@ -1747,7 +1747,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
         plan.Entities.EnsureDefaults()
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
         If plan.RequestedFields Is Nothing Then plan.RequestedFields = New List(Of String)()
         If plan.NeedsResolution Is Nothing Then plan.NeedsResolution = New List(Of String)()
 
@@ -2180,8 +2180,8 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
         plan.Entities.EnsureDefaults()
-        If plan.Entities.Account Is Nothing Then plan.Entities.Account = New SilaEntityRef("account")
-        If plan.Entities.Store Is Nothing Then plan.Entities.Store = New SilaEntityRef("store")
+        If plan.Entities.Account Is Nothing Then plan.Entities.Account = New VelratoEntityRef("account")
+        If plan.Entities.Store Is Nothing Then plan.Entities.Store = New VelratoEntityRef("store")
 
         Dim accountName = CleanInvoiceEntityText(SilaCanonicalTerms.ExtractTextAfterKeywords(plan.UserText, {"المندوب", "مندوب"}))
         If accountName <> "" Then
@@ -2467,7 +2467,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
                                     (queryShape <> "" AndAlso Not String.Equals(queryShape, "single_lookup", StringComparison.OrdinalIgnoreCase) AndAlso Not String.Equals(queryShape, "statement", StringComparison.OrdinalIgnoreCase)))
 
         If plan.Entities.Customer IsNot Nothing AndAlso plan.Entities.Customer.HasUserValue() Then
-            If plan.Entities.Account Is Nothing Then plan.Entities.Account = New SilaEntityRef("account")
+            If plan.Entities.Account Is Nothing Then plan.Entities.Account = New VelratoEntityRef("account")
             If Not plan.Entities.Account.HasUserValue() Then
                 plan.Entities.Account.Text = FirstEntityValue(plan.Entities.Customer)
             End If
@@ -2478,7 +2478,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             Return
         End If
 
-        If plan.Entities.Account Is Nothing Then plan.Entities.Account = New SilaEntityRef("account")
+        If plan.Entities.Account Is Nothing Then plan.Entities.Account = New VelratoEntityRef("account")
 
         If plan.Entities.Account.HasUserValue() AndAlso Not IsResolvedEntityLocked(plan.Entities.Account) Then
             Dim currentAccountText = FirstEntityValue(plan.Entities.Account)
@@ -2527,7 +2527,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
     Private Shared Sub EnsureAccountContactAndGroupSemantics(plan As SilaQueryPlan, logContext As SilaAiLogContext)
         If plan Is Nothing Then Return
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
 
         If SilaBusinessRules.IsCustomerContactIntent(plan) Then
             plan.Measure = "customer_contacts"
@@ -2568,7 +2568,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             RemoveNeedResolution(plan, "account")
             RemoveNeedResolution(plan, "customer")
             EnsureFilter(plan, "tree_name_3", "=", groupScopeValue)
-            Dim currencyFilter As SilaPlanFilter = Nothing
+            Dim currencyFilter As VelratoPlanFilter = Nothing
             If SilaSemanticParser.TryDetectStatementCurrencyFilter(plan.UserText, currencyFilter) AndAlso currencyFilter IsNot Nothing Then
                 EnsureFilter(plan, currencyFilter.Field, If(currencyFilter.Operator, "="), currencyFilter.Value)
             End If
@@ -2600,14 +2600,14 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             Return
         End If
 
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
         For Each filterItem In plan.Filters
             If filterItem Is Nothing Then Continue For
             Dim fieldName = (If(filterItem.Field, "")).Trim().ToLowerInvariant()
             If fieldName = "currency_id" OrElse fieldName = "currency_name" Then Return
         Next
 
-        Dim currencyFilter As SilaPlanFilter = Nothing
+        Dim currencyFilter As VelratoPlanFilter = Nothing
         If SilaSemanticParser.TryDetectStatementCurrencyFilter(plan.UserText, currencyFilter) AndAlso currencyFilter IsNot Nothing Then
             EnsureFilter(plan, currencyFilter.Field, currencyFilter.Operator, currencyFilter.Value, currencyFilter.ValueTo)
         End If
@@ -2615,7 +2615,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
     Private Shared Sub EnsureAccountReportFilters(plan As SilaQueryPlan, logContext As SilaAiLogContext)
         If plan Is Nothing Then Return
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
 
         Dim appliedFilters As New List(Of Dictionary(Of String, Object))
 
@@ -2655,12 +2655,12 @@ Public NotInheritable Class SilaQueryPlanNormalizer
 
     Private Shared Sub EnsureAccountReportSorting(plan As SilaQueryPlan)
         If plan Is Nothing Then Return
-        If plan.Sort Is Nothing Then plan.Sort = New List(Of SilaPlanSort)()
+        If plan.Sort Is Nothing Then plan.Sort = New List(Of VelratoPlanSort)()
 
         If plan.QueryShape = "ranking" OrElse
            plan.Action = "ranking" Then
             If Not HasSort(plan, "account_balance") Then
-                plan.Sort.Add(New SilaPlanSort() With {
+                plan.Sort.Add(New VelratoPlanSort() With {
                     .Field = "account_balance",
                     .Direction = If(SilaBusinessRules.IsCreditorIntent(plan), "asc", "desc")
                 })
@@ -2670,7 +2670,7 @@ Public NotInheritable Class SilaQueryPlanNormalizer
             End If
         Else
             If plan.Sort.Count = 0 Then
-                plan.Sort.Add(New SilaPlanSort() With {
+                plan.Sort.Add(New VelratoPlanSort() With {
                     .Field = If(SilaBusinessRules.IsDebtorIntent(plan) OrElse SilaBusinessRules.IsCreditorIntent(plan), "account_balance", "account_name"),
                     .Direction = If(SilaBusinessRules.IsCreditorIntent(plan), "asc", If(SilaBusinessRules.IsDebtorIntent(plan), "desc", "asc"))
                 })

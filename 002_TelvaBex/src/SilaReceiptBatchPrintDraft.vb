@@ -12,7 +12,7 @@ Public Class SilaReceiptBatchPrintDraft
     ''' Lists and the plan are created per instance, never shared between drafts.
     ''' </summary>
     Public Property SelectedDocumentTypeIds As New List(Of Integer)
-    Public Property BookOptions As New List(Of SilaSuggestionOption)
+    Public Property BookOptions As New List(Of VelratoSuggestionOption)
     Public Property Plan As New SilaQueryPlan
     Public Property MatchedCount As Integer = 0
 End Class

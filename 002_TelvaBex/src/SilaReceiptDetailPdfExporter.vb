@@ -20,7 +20,7 @@ Public NotInheritable Class SilaReceiptDetailPdfExporter
         ' An empty input returns Nothing before any database or thread work.
         If receiptRows Is Nothing OrElse receiptRows.Rows.Count = 0 Then Return Nothing
         Dim scope As SilaCapturedReportReadScope
-        Dim capturedFormats As SilaNumberFormat.Snapshot
+        Dim capturedFormats As VelratoNumberFormat.Snapshot
         Try
             ' The scope and number formats are captured here on the calling thread, before the
             ' worker thread starts. If the capture fails, nothing is exported and the result
@@ -60,7 +60,7 @@ Public NotInheritable Class SilaReceiptDetailPdfExporter
         Return result
     End Function
 
-    Private Shared Function ExportCore(receiptRows As DataTable, plan As SilaQueryPlan, logContext As SilaAiLogContext, numberFormats As SilaNumberFormat.Snapshot) As SilaPdfExportResult
+    Private Shared Function ExportCore(receiptRows As DataTable, plan As SilaQueryPlan, logContext As SilaAiLogContext, numberFormats As VelratoNumberFormat.Snapshot) As SilaPdfExportResult
         Directory.CreateDirectory(SilaPdfResultExporter.PdfFolderPath)
 
         ' Only the first row of receiptRows is exported. Any further rows are ignored.
@@ -92,7 +92,7 @@ Public NotInheritable Class SilaReceiptDetailPdfExporter
         Return Nothing
     End Function
 
-    Private Shared Function TryExportFromStoredLayout(receiptRows As DataTable, logContext As SilaAiLogContext, firstRow As DataRow, fullPath As String, fileName As String, title As String, numberFormats As SilaNumberFormat.Snapshot) As SilaPdfExportResult
+    Private Shared Function TryExportFromStoredLayout(receiptRows As DataTable, logContext As SilaAiLogContext, firstRow As DataRow, fullPath As String, fileName As String, title As String, numberFormats As VelratoNumberFormat.Snapshot) As SilaPdfExportResult
         Dim documentTypeId = ReadInteger(firstRow, "DocumentTypeId")
         Dim layout As SilaReceiptReportLayoutLoader.LoadedReceiptReportLayout = Nothing
         Try
@@ -115,7 +115,7 @@ Public NotInheritable Class SilaReceiptDetailPdfExporter
         End Try
     End Function
 
-    Private Shared Function TryExportFromReportClass(receiptRows As DataTable, logContext As SilaAiLogContext, firstRow As DataRow, fullPath As String, fileName As String, title As String, numberFormats As SilaNumberFormat.Snapshot) As SilaPdfExportResult
+    Private Shared Function TryExportFromReportClass(receiptRows As DataTable, logContext As SilaAiLogContext, firstRow As DataRow, fullPath As String, fileName As String, title As String, numberFormats As VelratoNumberFormat.Snapshot) As SilaPdfExportResult
         Dim documentTypeId = ReadInteger(firstRow, "DocumentTypeId")
 
         Try
@@ -131,7 +131,7 @@ Public NotInheritable Class SilaReceiptDetailPdfExporter
         End Try
     End Function
 
-    Private Shared Sub ExportDevExpressReceiptReport(report As XtraReport, receiptRows As DataTable, logContext As SilaAiLogContext, firstRow As DataRow, fullPath As String, layoutSource As String, reportName As String, numberFormats As SilaNumberFormat.Snapshot)
+    Private Shared Sub ExportDevExpressReceiptReport(report As XtraReport, receiptRows As DataTable, logContext As SilaAiLogContext, firstRow As DataRow, fullPath As String, layoutSource As String, reportName As String, numberFormats As VelratoNumberFormat.Snapshot)
         report.DataSource = receiptRows
         report.DataMember = ""
         ' Without this the viewer would prompt for parameter values. All values are set in
@@ -159,7 +159,7 @@ Public NotInheritable Class SilaReceiptDetailPdfExporter
         report.ExportToPdf(fullPath)
     End Sub
 
-    Private Shared Sub ApplyReportParameters(report As XtraReport, receiptRow As DataRow, companyInfo As DataRow, userInfo As DataRow, logContext As SilaAiLogContext, numberFormats As SilaNumberFormat.Snapshot)
+    Private Shared Sub ApplyReportParameters(report As XtraReport, receiptRow As DataRow, companyInfo As DataRow, userInfo As DataRow, logContext As SilaAiLogContext, numberFormats As VelratoNumberFormat.Snapshot)
         Dim applied As New List(Of String)()
         Dim clientName = FirstNonEmpty(ReadText(companyInfo, "Titel"), ReadText(companyInfo, "ClientName"))
         Dim currencyName = FirstNonEmpty(ReadText(receiptRow, "CurrName"), ReadText(receiptRow, "CurrencyName"), SafeSystemCurrencyName())

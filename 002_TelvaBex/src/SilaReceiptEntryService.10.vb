@@ -43,7 +43,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 
     Private Class SilaReceiptAccountResolution
         Public Property ResolvedAccount As SilaReceiptAccountInfo
-        Public Property Suggestions As New List(Of SilaSuggestionOption)
+        Public Property Suggestions As New List(Of VelratoSuggestionOption)
         Public Property Message As String = ""
     End Class
 
@@ -55,7 +55,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 
     Private Class SilaReceiptCurrencyResolution
         Public Property ResolvedCurrency As SilaReceiptCurrencyInfo
-        Public Property Suggestions As New List(Of SilaSuggestionOption)
+        Public Property Suggestions As New List(Of VelratoSuggestionOption)
     End Class
 End Class
 

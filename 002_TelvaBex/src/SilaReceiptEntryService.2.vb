@@ -3,7 +3,7 @@ Imports System.Data
 Partial Public NotInheritable Class SilaReceiptEntryService
 
     Private Shared Function EnsureAccountResolved(chatId As Long,
-                                                   draft As SilaReceiptEntryDraft,
+                                                   draft As VelratoReceiptEntryDraft,
                                                    side As String,
                                                    logContext As SilaAiLogContext) As SilaProcessResult
         Dim isCredit As Boolean = String.Equals(side, "credit", StringComparison.OrdinalIgnoreCase)
@@ -30,7 +30,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 
             Dim account As SilaReceiptAccountInfo = LoadAccountById(presetAccountId, logContext)
             Dim refusal As String
-            Dim pickerOptions As New List(Of SilaSuggestionOption)
+            Dim pickerOptions As New List(Of VelratoSuggestionOption)
             If account Is Nothing Then
                 refusal = DescribeUnavailableAccount(presetAccountId, logContext)
             ElseIf Not account.IsLeaf Then
@@ -118,7 +118,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Dim selectedMissingField As String = If(isCredit, PendingCreditAccount, PendingDebitAccount)
         draft.MissingField = selectedMissingField
 
-        Dim suggestions As List(Of SilaSuggestionOption) = If(resolution.Suggestions, New List(Of SilaSuggestionOption))
+        Dim suggestions As List(Of VelratoSuggestionOption) = If(resolution.Suggestions, New List(Of VelratoSuggestionOption))
         Dim suggestionSession As SilaPendingPlanSession = SaveDraftSession(chatId, draft, selectedMissingField, suggestions)
         Dim accountMarkup As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = Nothing
 
@@ -139,13 +139,13 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     End Function
 
     Private Shared Function Me_DefaultCashbox(rule As SilaReceiptSideRule,
-                                              draft As SilaReceiptEntryDraft,
+                                              draft As VelratoReceiptEntryDraft,
                                               side As String,
                                               logContext As SilaAiLogContext) As SilaReceiptAccountInfo
         Return DefaultCashbox(rule, draft, side, logContext)
     End Function
 
-    Private Shared Sub ApplyAccount(draft As SilaReceiptEntryDraft,
+    Private Shared Sub ApplyAccount(draft As VelratoReceiptEntryDraft,
                                      side As String,
                                      account As SilaReceiptAccountInfo,
                                      logContext As SilaAiLogContext)
@@ -162,7 +162,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         LogAccountSideSelectionApplied(side, account, logContext)
     End Sub
 
-    Private Shared Function BuildAccountSidePrompt(draft As SilaReceiptEntryDraft,
+    Private Shared Function BuildAccountSidePrompt(draft As VelratoReceiptEntryDraft,
                                                     side As String,
                                                     detailMessage As String,
                                                     logContext As SilaAiLogContext) As String
@@ -177,7 +177,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     ''' <summary>
     ''' Payment receipts settle the debit side first; all others settle the credit side first.
     ''' </summary>
-    Private Shared Function GetReceiptAccountResolutionOrder(draft As SilaReceiptEntryDraft) As List(Of String)
+    Private Shared Function GetReceiptAccountResolutionOrder(draft As VelratoReceiptEntryDraft) As List(Of String)
         Dim result As New List(Of String)()
 
         If IsPaymentReceipt(draft) Then
@@ -195,7 +195,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     ''' A receipt counts as a payment if ReceiptKind is "payment" (trimmed, any case) or
     ''' FormTypeNumber is 9. A null draft is not a payment.
     ''' </summary>
-    Private Shared Function IsPaymentReceipt(draft As SilaReceiptEntryDraft) As Boolean
+    Private Shared Function IsPaymentReceipt(draft As VelratoReceiptEntryDraft) As Boolean
         If draft Is Nothing Then Return False
         If String.Equals(If(draft.ReceiptKind, "").Trim(), "payment", StringComparison.OrdinalIgnoreCase) Then Return True
         Return draft.FormTypeNumber = 9
@@ -214,7 +214,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     End Function
 
     Private Shared Sub LogReceiptAccountPrompt(side As String,
-                                               draft As SilaReceiptEntryDraft,
+                                               draft As VelratoReceiptEntryDraft,
                                                prompt As String,
                                                suggestionCount As Integer,
                                                logContext As SilaAiLogContext)
@@ -229,7 +229,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     End Sub
 
     Private Shared Function EnsureCostCenterResolved(chatId As Long,
-                                                     draft As SilaReceiptEntryDraft,
+                                                     draft As VelratoReceiptEntryDraft,
                                                      logContext As SilaAiLogContext) As SilaProcessResult
         ' Resolution is skipped when an id is already set or there is no text. In that case the
         ' user is asked only if the id is still 0 and a cost centre is required.
@@ -243,7 +243,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
             Return Nothing
         End If
 
-        Dim result As SilaEntityResolutionResult = SilaCostCenterResolver.Resolve(New SilaEntityRef("cost_center") With {.Text = draft.CostCenterText}, logContext)
+        Dim result As SilaEntityResolutionResult = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = draft.CostCenterText}, logContext)
         If result IsNot Nothing AndAlso result.ResolvedEntity IsNot Nothing Then
             ' A match without an Id is not accepted; it falls through to the suggestions.
             If result.ResolvedEntity.Id.HasValue Then
@@ -255,7 +255,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         End If
 
         If result IsNot Nothing AndAlso result.Suggestions IsNot Nothing AndAlso result.Suggestions.Count > 0 Then
-            Dim costCenterSuggestions As List(Of SilaSuggestionOption) = ConvertOptions(result.Suggestions, PendingCostCenter)
+            Dim costCenterSuggestions As List(Of VelratoSuggestionOption) = ConvertOptions(result.Suggestions, PendingCostCenter)
             draft.MissingField = PendingCostCenter
             Dim session As SilaPendingPlanSession = SaveDraftSession(chatId, draft, PendingCostCenter, costCenterSuggestions)
             Dim markup As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup = SilaTelegramInlinePicker.BuildPicker(session.SessionId, PendingCostCenter, costCenterSuggestions, logContext)
@@ -267,7 +267,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Return SilaProcessResult.CreateFailure("لم أجد مركز تكلفة مطابقاً لـ """ & draft.CostCenterText & """.", "")
     End Function
 
-    Private Shared Sub EnsureDefaultCurrency(draft As SilaReceiptEntryDraft,
+    Private Shared Sub EnsureDefaultCurrency(draft As VelratoReceiptEntryDraft,
                                              logContext As SilaAiLogContext)
         ' Typed text that is not an alias for the default currency is left for
         ' EnsureCurrencyResolved to look up.
@@ -303,7 +303,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     End Sub
 
     Private Shared Function EnsureCurrencyResolved(chatId As Long,
-                                                   draft As SilaReceiptEntryDraft,
+                                                   draft As VelratoReceiptEntryDraft,
                                                    logContext As SilaAiLogContext) As SilaProcessResult
         If draft.CurrID > 0 Then Return Nothing
 
@@ -330,7 +330,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Return SilaProcessResult.CreateFailure("لم أجد العملة المطلوبة. اكتب اسم العملة بشكل أوضح.", "")
     End Function
 
-    Private Shared Sub ApplyCurrency(draft As SilaReceiptEntryDraft,
+    Private Shared Sub ApplyCurrency(draft As VelratoReceiptEntryDraft,
                                      currency As SilaReceiptCurrencyInfo,
                                      logContext As SilaAiLogContext)
         draft.CurrID = currency.CurrID
@@ -339,7 +339,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         draft.CurrSarf = If(currency.CurrSarf > 0, currency.CurrSarf, 1D)
     End Sub
 
-    Private Shared Function ValidateDraft(draft As SilaReceiptEntryDraft,
+    Private Shared Function ValidateDraft(draft As VelratoReceiptEntryDraft,
                                           ByRef message As String,
                                           logContext As SilaAiLogContext) As Boolean
         If draft Is Nothing Then
@@ -446,14 +446,14 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Return False
     End Function
 
-    Private Shared Function SaveDraft(draft As SilaReceiptEntryDraft,
-                                      logContext As SilaAiLogContext) As SilaReceiptEntrySaveResult
+    Private Shared Function SaveDraft(draft As VelratoReceiptEntryDraft,
+                                      logContext As SilaAiLogContext) As VelratoReceiptEntrySaveResult
         Dim connectionString As String = SilaSqlExecutor.GetConnectionString()
         If String.IsNullOrWhiteSpace(connectionString) Then Throw New Exception("تعذر قراءة اتصال قاعدة البيانات.")
 
         ' The connection string in use at save time is kept so the PDF step can refuse to print if
         ' the active connection has changed since.
-        Dim result As New SilaReceiptEntrySaveResult With {.CapturedPrintSource = connectionString}
+        Dim result As New VelratoReceiptEntrySaveResult With {.CapturedPrintSource = connectionString}
         Dim saveUser As Integer = SafeCurrentUserId()
         SilaUserHistoryService.LogUserContextAppliedToSave("receipt_entry", saveUser, logContext)
         ' Amounts are kept to 3 decimals, and the local amount is rounded only after applying the
@@ -568,7 +568,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     ''' This runs after commit. A failure here leaves the receipt saved and only reports a message.
     ''' It returns False with no message when there is no QaidID.
     ''' </summary>
-    Private Shared Function UpdateAccountBalancesAfterCommit(saveResult As SilaReceiptEntrySaveResult,
+    Private Shared Function UpdateAccountBalancesAfterCommit(saveResult As VelratoReceiptEntrySaveResult,
                                                              logContext As SilaAiLogContext,
                                                              ByRef failureMessage As String) As Boolean
         failureMessage = ""
@@ -583,7 +583,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         End Try
     End Function
 
-    Private Shared Function GenerateReceiptPdfAfterSave(saveResult As SilaReceiptEntrySaveResult,
+    Private Shared Function GenerateReceiptPdfAfterSave(saveResult As VelratoReceiptEntrySaveResult,
                                                          logContext As SilaAiLogContext,
                                                          ByRef failureMessage As String) As SilaPdfExportResult
         failureMessage = ""
@@ -636,7 +636,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 
     Private Shared Sub InsertQaidRows(con As SqlClient.SqlConnection,
                                       tx As SqlClient.SqlTransaction,
-                                      draft As SilaReceiptEntryDraft,
+                                      draft As VelratoReceiptEntryDraft,
                                       qaidId As Integer,
                                       esalId As Integer,
                                       amount As Decimal,

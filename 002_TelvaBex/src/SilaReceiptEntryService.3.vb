@@ -86,7 +86,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
       cmd.Parameters.Add(New SqlParameter("@esal_id", SqlDbType.Int) With {.Value = esalId})
       cmd.Parameters.Add(New SqlParameter("@document_type", SqlDbType.Int) With {.Value = documentType})
       Dim current = Convert.ToString(cmd.ExecuteScalar(), CultureInfo.InvariantCulture).Trim()
-      Return SilaDocumentNumbering.NextOrClassic(con, tx, documentType, GetNextSerial(current), Nothing)
+      Return VelratoDocumentNumbering.NextOrClassic(con, tx, documentType, GetNextSerial(current), Nothing)
     End Using
   End Function
 
@@ -133,7 +133,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
       ByVal suggestionEntityType As String,
       ByVal logContext As SilaAiLogContext,
       Optional ByVal rule As SilaReceiptSideRule = Nothing,
-      Optional ByVal draft As SilaReceiptEntryDraft = Nothing,
+      Optional ByVal draft As VelratoReceiptEntryDraft = Nothing,
       Optional ByVal side As String = "") As SilaReceiptAccountResolution
     Dim result As New SilaReceiptAccountResolution()
     Dim clean = SilaTreeResolver.CleanNameTerm(term)
@@ -404,11 +404,11 @@ WHERE " & treeActive & "
 
   Private Shared Function BuildAccountOptions(
       ByVal dt As DataTable,
-      ByVal entityType As String) As List(Of SilaSuggestionOption)
-    Dim result As New List(Of SilaSuggestionOption)()
+      ByVal entityType As String) As List(Of VelratoSuggestionOption)
+    Dim result As New List(Of VelratoSuggestionOption)()
     If dt Is Nothing Then Return result
     For Each row As DataRow In dt.Rows
-      result.Add(New SilaSuggestionOption() With {
+      result.Add(New VelratoSuggestionOption() With {
         .EntityType = entityType,
         .EntityId = Convert.ToInt32(row("TreeID"), CultureInfo.InvariantCulture),
         .Label = SilaTreeResolver.OneLine(Convert.ToString(row("TreeName"), CultureInfo.InvariantCulture)),
@@ -422,7 +422,7 @@ WHERE " & treeActive & "
 
   Private Shared Function SearchReceiptSheets(
       ByVal sourceText As String,
-      ByVal logContext As SilaAiLogContext) As List(Of SilaSuggestionOption)
+      ByVal logContext As SilaAiLogContext) As List(Of VelratoSuggestionOption)
     Dim sheetActive = ActiveRowPredicate("TblSheet", "s")
     Dim dt = SilaSqlExecutor.ExecuteLookup(
      "SELECT TOP 50" & vbLf & "  s.SheetID,
@@ -436,7 +436,7 @@ ORDER BY s.SheetName, s.SheetID",
       New SqlParameter() {}, logContext)
 
     dt = SilaPermissionService.FilterSheetRows(dt, logContext)
-    Dim result As New List(Of SilaSuggestionOption)()
+    Dim result As New List(Of VelratoSuggestionOption)()
     Dim normalizedSource = NormalizeForMatch(sourceText)
     For Each row As DataRow In dt.Rows
       Dim sheetName = Convert.ToString(row("SheetName"), CultureInfo.InvariantCulture).Trim()
@@ -455,7 +455,7 @@ ORDER BY s.SheetName, s.SheetID",
         score = Math.Max(score, 0.95D)
       End If
 
-      result.Add(New SilaSuggestionOption() With {
+      result.Add(New VelratoSuggestionOption() With {
         .EntityType = PendingSheet,
         .EntityId = Convert.ToInt32(row("SheetID"), CultureInfo.InvariantCulture),
         .Label = sheetName,

@@ -49,7 +49,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
             Return result
         End If
         For Each row As DataRow In table.Rows
-            result.Suggestions.Add(New SilaSuggestionOption With {
+            result.Suggestions.Add(New VelratoSuggestionOption With {
                 .EntityType = PendingCurrency,
                 .EntityId = Convert.ToInt32(row("CurrID"), CultureInfo.InvariantCulture),
                 .Label = Convert.ToString(row("CurrName"), CultureInfo.InvariantCulture).Trim(),
@@ -85,7 +85,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 
 #Region "Session Helpers"
 
-    Private Shared Function SaveDraftSession(chatId As Long, draft As SilaReceiptEntryDraft, pendingEntityType As String, options As List(Of SilaSuggestionOption)) As SilaPendingPlanSession
+    Private Shared Function SaveDraftSession(chatId As Long, draft As VelratoReceiptEntryDraft, pendingEntityType As String, options As List(Of VelratoSuggestionOption)) As SilaPendingPlanSession
         If draft.SessionId = "" Then draft.SessionId = Guid.NewGuid().ToString("N").Substring(0, 12)
         Dim session As New SilaPendingPlanSession() With {
             .SessionId = draft.SessionId,
@@ -96,14 +96,14 @@ Partial Public NotInheritable Class SilaReceiptEntryService
             .CreatedAt = DateTime.Now,
             .ExpiresAt = DateTime.Now.AddMinutes(15)
         }
-        session.Options = If(options, New List(Of SilaSuggestionOption))
+        session.Options = If(options, New List(Of VelratoSuggestionOption))
         SilaAiSessionStore.SavePendingPlan(session)
         Return session
     End Function
 
-    Private Shared Function DeserializeDraft(json As String) As SilaReceiptEntryDraft
+    Private Shared Function DeserializeDraft(json As String) As VelratoReceiptEntryDraft
         Try
-            Return Newtonsoft.Json.JsonConvert.DeserializeObject(Of SilaReceiptEntryDraft)(If(json, ""))
+            Return Newtonsoft.Json.JsonConvert.DeserializeObject(Of VelratoReceiptEntryDraft)(If(json, ""))
         Catch
             Return Nothing
         End Try
@@ -117,7 +117,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         })
     End Function
 
-    Private Shared Function BuildConfirmationMessage(draft As SilaReceiptEntryDraft) As String
+    Private Shared Function BuildConfirmationMessage(draft As VelratoReceiptEntryDraft) As String
         Return "سيتم إنشاء " & If(draft.SheetName, "إيصال") & ":" & Environment.NewLine &
                "الدفتر: " & draft.SheetId.ToString(CultureInfo.InvariantCulture) & " - " & draft.SheetName & Environment.NewLine &
                "الحساب الدائن: " & FormatAccount(draft.CreditAccountCode, draft.CreditAccountName) & Environment.NewLine &
@@ -141,12 +141,12 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Return value.ToString("N3", CultureInfo.InvariantCulture)
     End Function
 
-    Private Shared Function ConvertOptions(options As IEnumerable(Of SilaSuggestionOption), entityType As String) As List(Of SilaSuggestionOption)
-        Dim result As New List(Of SilaSuggestionOption)()
+    Private Shared Function ConvertOptions(options As IEnumerable(Of VelratoSuggestionOption), entityType As String) As List(Of VelratoSuggestionOption)
+        Dim result As New List(Of VelratoSuggestionOption)()
         If options Is Nothing Then Return result
         For Each item In options
             If item Is Nothing Then Continue For
-            result.Add(New SilaSuggestionOption With {
+            result.Add(New VelratoSuggestionOption With {
                 .EntityType = entityType,
                 .EntityId = item.EntityId,
                 .Label = item.Label,
@@ -245,7 +245,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Return ""
     End Function
 
-    Private Shared Sub ExtractAmounts(draft As SilaReceiptEntryDraft, text As String, logContext As SilaAiLogContext)
+    Private Shared Sub ExtractAmounts(draft As VelratoReceiptEntryDraft, text As String, logContext As SilaAiLogContext)
         Dim amount As Decimal
         amount = 0D
         If TryExtractAmount(text, amount, logContext) Then draft.Amount = amount

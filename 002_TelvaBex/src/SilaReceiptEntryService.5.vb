@@ -40,7 +40,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Return amount > 0D
     End Function
 
-    Private Shared Sub ExtractCostCenterText(ByVal draft As SilaReceiptEntryDraft, ByVal text As String)
+    Private Shared Sub ExtractCostCenterText(ByVal draft As VelratoReceiptEntryDraft, ByVal text As String)
         Dim costCenterMatch = Regex.Match(
             text,
             "(?:مركز\s+تكلفة|مركز\s+كلفة|تكلفة)\s+(.+?)(?=\s+(?:من|الى|إلى|بقيمة|قيمة|بمبلغ|مبلغ|خصم|بيان)\b|$)",
@@ -51,7 +51,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         End If
     End Sub
 
-    Private Shared Sub ExtractCurrencyText(ByVal draft As SilaReceiptEntryDraft, ByVal text As String)
+    Private Shared Sub ExtractCurrencyText(ByVal draft As VelratoReceiptEntryDraft, ByVal text As String)
         Dim normalized = NormalizeForMatch(text)
         If ContainsAny(normalized, "دينار", "بالدينار") Then
             draft.CurrencyText = "دينار"
@@ -62,7 +62,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         If currencyMatch.Success Then draft.CurrencyText = currencyMatch.Groups(1).Value.Trim()
     End Sub
 
-    Private Shared Sub ExtractAccountsAndNote(ByVal draft As SilaReceiptEntryDraft, ByVal text As String, ByVal logContext As SilaAiLogContext)
+    Private Shared Sub ExtractAccountsAndNote(ByVal draft As VelratoReceiptEntryDraft, ByVal text As String, ByVal logContext As SilaAiLogContext)
         Dim accountText = RemoveNonAccountSegments(text)
         Dim firstAccount As String = ""
         Dim secondAccount As String = ""
@@ -284,7 +284,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Return mentionsAmountOrNote AndAlso (mentionsReplace OrElse Regex.IsMatch(NormalizeDigits(normalized), "^(?:ال)?(?:مبلغ|قيمه|بيان|خصم)\s"))
     End Function
 
-    Private Shared Sub ApplyDraftEditText(ByVal draft As SilaReceiptEntryDraft, ByVal text As String, ByVal logContext As SilaAiLogContext)
+    Private Shared Sub ApplyDraftEditText(ByVal draft As VelratoReceiptEntryDraft, ByVal text As String, ByVal logContext As SilaAiLogContext)
         Dim normalized = NormalizeForMatch(text)
         Dim amount As Decimal = 0D
         ' Only the first matching field is edited, in the order amount, discount, note, cost
@@ -294,7 +294,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         ElseIf normalized.Contains("خصم") Then
             ' A scratch draft keeps ExtractAmounts from touching the other fields of the open
             ' draft. Only the discount is copied back.
-            Dim tempDraft = New SilaReceiptEntryDraft()
+            Dim tempDraft = New VelratoReceiptEntryDraft()
             ExtractAmounts(tempDraft, text, logContext)
             draft.Discount = tempDraft.Discount
         ElseIf normalized.Contains("بيان") OrElse normalized.Contains("ملاحظه") Then

@@ -149,7 +149,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     ' ---------------- صلاحية قيد الشجرة لكل طرف ----------------
     ' قصر الطرف على الحسابات المباشرة تحت جذور الدفتر، وعلى طرف الخزينة
     ' تُضاف صناديق المستخدم الخاصة. لا تقييد إذا لم يكن للدفتر جذر لهذا الطرف.
-    Private Shared Function LoadSideRule(ByVal draft As SilaReceiptEntryDraft, ByVal side As String,
+    Private Shared Function LoadSideRule(ByVal draft As VelratoReceiptEntryDraft, ByVal side As String,
                                          ByVal logContext As SilaAiLogContext) As SilaReceiptSideRule
         Dim rule As New SilaReceiptSideRule()
         If draft Is Nothing OrElse draft.SheetId <= 0 Then Return rule
@@ -277,7 +277,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     ' في الدفتر، دون أي لغة مبرمج، تاركاً نيّته كما نطق بها.
     Private Shared Function RuleRefusal(ByVal account As SilaReceiptAccountInfo,
                                         ByVal rule As SilaReceiptSideRule,
-                                        ByVal draft As SilaReceiptEntryDraft, ByVal side As String,
+                                        ByVal draft As VelratoReceiptEntryDraft, ByVal side As String,
                                         ByVal logContext As SilaAiLogContext) As String
         If account Is Nothing OrElse RuleAllows(account, rule, logContext) Then Return ""
         Dim facts As SilaTreeFacts = TreeFacts(account.TreeId, logContext)
@@ -313,7 +313,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 
     ' تسمية الطرف حسب نوع الإيصال: في القبض الدائن (الدافع) عميل عادي،
     ' وفي الصرف المدين (المستلم) عميل عادي.
-    Private Shared Function SideLabel(ByVal draft As SilaReceiptEntryDraft, ByVal side As String) As String
+    Private Shared Function SideLabel(ByVal draft As VelratoReceiptEntryDraft, ByVal side As String) As String
         Dim credit As Boolean = String.Equals(side, "credit", StringComparison.OrdinalIgnoreCase)
         ' Form type 12 uses plain debit/credit labels whether or not it is a payment.
         If draft IsNot Nothing AndAlso draft.FormTypeNumber = 12 Then
@@ -351,7 +351,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 
     ' الخزينة الافتراضية للقبض/الصرف: أول صندوق خاص بالمستخدم يكون حساباً
     ' تحليلياً مسموحاً في هذا الدفتر.
-    Private Shared Function DefaultCashbox(ByVal rule As SilaReceiptSideRule, ByVal draft As SilaReceiptEntryDraft,
+    Private Shared Function DefaultCashbox(ByVal rule As SilaReceiptSideRule, ByVal draft As VelratoReceiptEntryDraft,
                                            ByVal side As String, ByVal logContext As SilaAiLogContext) As SilaReceiptAccountInfo
         If rule Is Nothing OrElse Not rule.IsCashSide OrElse draft Is Nothing OrElse
            (draft.FormTypeNumber <> 8 AndAlso draft.FormTypeNumber <> 9) Then Return Nothing
@@ -477,7 +477,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         End If
 
         Dim normalizedNote As String = If(note, "").Trim()
-        Dim draft As New SilaReceiptEntryDraft() With {
+        Dim draft As New VelratoReceiptEntryDraft() With {
             .ChatId = chatId,
             .ReceiptKind = normalizedKind,
             .OriginalText = If(normalizedKind = "receipt", "إيصال قبض ", "إيصال صرف ") & normalizedNote,

@@ -6,10 +6,10 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 #Region " Web save/replace "
 
     ''' <summary>واجهة تشغيل الويب: كتابة النسخة الحالية من جانب العميل بدون تحميل أي جلسة شاشة معارف.</summary>
-    Friend Shared Function SaveWebReceipt(c As SqlConnection, tx As SqlTransaction, draft As SilaReceiptEntryDraft,
+    Friend Shared Function SaveWebReceipt(c As SqlConnection, tx As SqlTransaction, draft As VelratoReceiptEntryDraft,
                                           userId As Integer, shift As Long, Optional documentDate As DateTime? = Nothing,
                                           Optional desktopLane As Boolean = False,
-                                          Optional replay As SilaReceiptReplayFields = Nothing) As SilaReceiptEntrySaveResult
+                                          Optional replay As SilaReceiptReplayFields = Nothing) As VelratoReceiptEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
         ' Writability is checked before any lock or row is taken.
         SilaStoreRepository.DemandWritable(c, tx)
@@ -40,7 +40,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         ' The import draft's date wins, then the documentDate argument, then today. The time part
         ' is always dropped.
         Dim docDate = If(TryCast(draft, SilaReceiptImportDraft)?.DocumentDate?.Date, If(documentDate?.Date, now.Date))
-        Dim result As New SilaReceiptEntrySaveResult
+        Dim result As New VelratoReceiptEntrySaveResult
         ' Takes a transaction-owned exclusive app lock for each SheetId, so two saves of the same
         ' document type cannot draw the same number. It waits up to 20 seconds and is released at
         ' commit or rollback. A negative lock result raises error 51420.
@@ -170,13 +170,13 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     ''' <summary>
     ''' Missing side cost centers fall back to the shared CostCenterId before comparing.
     ''' </summary>
-    Private Shared Function SameSide(draft As SilaReceiptEntryDraft) As Boolean
+    Private Shared Function SameSide(draft As VelratoReceiptEntryDraft) As Boolean
         Return draft.DebitAccountId = draft.CreditAccountId AndAlso (If(draft.DebitCostCenterId, draft.CostCenterId) = If(draft.CreditCostCenterId, draft.CostCenterId))
     End Function
 
     ''' <summary>Web foreign currency posting: mirrored difference pairs for the eligible budget accounts of
     ''' the voucher, followed by the currency cost recalculation.</summary>
-    Friend Shared Sub ApplyWebReceiptCurrency(c As SqlConnection, tx As SqlTransaction, draft As SilaReceiptEntryDraft,
+    Friend Shared Sub ApplyWebReceiptCurrency(c As SqlConnection, tx As SqlTransaction, draft As VelratoReceiptEntryDraft,
                                               qaidId As Integer, esalId As Integer,
                                               baseCurrencyId As Integer, currencyLicensed As Boolean,
                                               Optional written As List(Of SilaReceiptCurrencySettlement) = Nothing)
@@ -279,15 +279,15 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 
     ''' <summary>واجهة خدمة الويب لاستبدال سند موجود.</summary>
     Friend Shared Function ReplaceWebReceipt(c As SqlConnection, tx As SqlTransaction,
-                                             esalId As Integer, draft As SilaReceiptEntryDraft,
-                                             userId As Integer) As SilaReceiptEntrySaveResult
+                                             esalId As Integer, draft As VelratoReceiptEntryDraft,
+                                             userId As Integer) As VelratoReceiptEntrySaveResult
         Return ReplaceWebReceipt(c, tx, esalId, draft, userId, Nothing)
     End Function
 
     ''' <summary>واجهة خدمة الويب لاستبدال سند موجود وسحب البيانات الإضافية نفسها.</summary>
     Friend Shared Function ReplaceWebReceipt(c As SqlConnection, tx As SqlTransaction,
-                                             esalId As Integer, draft As SilaReceiptEntryDraft,
-                                             userId As Integer, replay As SilaReceiptReplayFields) As SilaReceiptEntrySaveResult
+                                             esalId As Integer, draft As VelratoReceiptEntryDraft,
+                                             userId As Integer, replay As SilaReceiptReplayFields) As VelratoReceiptEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
         SilaStoreRepository.DemandWritable(c, tx)
         ' Replace has no desktop lane, so same-side vouchers are always rejected.
@@ -333,7 +333,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Next
         SilaInventoryAtomicOperations.RefreshJournal(qaidId, c, tx)
         ' The existing document number is returned; replace never renumbers.
-        Return New SilaReceiptEntrySaveResult With {.EsalID = esalId, .QaidID = qaidId, .DocumentType = draft.SheetId,
+        Return New VelratoReceiptEntrySaveResult With {.EsalID = esalId, .QaidID = qaidId, .DocumentType = draft.SheetId,
                                                    .DocumentNo = Convert.ToString(existing.Rows(0)("DocumentNo"), CultureInfo.InvariantCulture)}
     End Function
 

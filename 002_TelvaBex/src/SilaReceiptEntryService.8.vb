@@ -22,7 +22,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         SilaInvoiceSettlementStatus.RefreshForReceipt(c, tx, esalId, sheetId, True)
     End Sub
 
-    Friend Shared Function SaveWebCurrencyEsal(c As SqlConnection, tx As SqlTransaction, d As SilaCurrencyEsalDraft, userId As Integer, shift As Long, Optional documentDate As Date? = Nothing, Optional pending As Boolean = False, Optional charges As SilaCurrencyEsalCharges = Nothing) As SilaReceiptEntrySaveResult
+    Friend Shared Function SaveWebCurrencyEsal(c As SqlConnection, tx As SqlTransaction, d As SilaCurrencyEsalDraft, userId As Integer, shift As Long, Optional documentDate As Date? = Nothing, Optional pending As Boolean = False, Optional charges As SilaCurrencyEsalCharges = Nothing) As VelratoReceiptEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
         SilaStoreRepository.DemandWritable(c, tx)
         If d.Kind <> 19 AndAlso d.Kind <> 20 Then Throw New InvalidOperationException("WEB_KIND_NOT_AVAILABLE")
@@ -36,7 +36,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Dim now = Date.Now
         Dim date1 = If(documentDate.HasValue, documentDate.Value.Date, now.Date)
         Dim wait = If(pending, 1, 0)
-        Dim result As New SilaReceiptEntrySaveResult With {.DocumentType = d.SheetId}
+        Dim result As New VelratoReceiptEntrySaveResult With {.DocumentType = d.SheetId}
         ' Takes a per-sheet exclusive app lock owned by the transaction, so two saves on one sheet
         ' cannot draw the same document number. It is released only at commit or rollback; after
         ' 20 seconds without it the save fails with WEB_DOCUMENT_NUMBER_BUSY.

@@ -126,7 +126,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         End Using
     End Function
 
-    Friend Shared Function ReplaceWebCurrencyEsal(ByVal c As SqlConnection, ByVal tx As SqlTransaction, ByVal esalId As Integer, ByVal d As SilaCurrencyEsalDraft, ByVal userId As Integer) As SilaReceiptEntrySaveResult
+    Friend Shared Function ReplaceWebCurrencyEsal(ByVal c As SqlConnection, ByVal tx As SqlTransaction, ByVal esalId As Integer, ByVal d As SilaCurrencyEsalDraft, ByVal userId As Integer) As VelratoReceiptEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
         SilaStoreRepository.DemandWritable(c, tx)
         ' Only kinds 19 and 20 are handled here.
@@ -180,7 +180,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Next
         ' Runs after the accounts are refreshed, once all the new legs exist.
         SilaInventoryAtomicOperations.RefreshJournal(qaidId, c, tx)
-        Return New SilaReceiptEntrySaveResult With {.EsalID = esalId, .QaidID = qaidId, .DocumentType = d.SheetId, .DocumentNo = Convert.ToString(current.Rows(0)("DocumentNo"), System.Globalization.CultureInfo.InvariantCulture)}
+        Return New VelratoReceiptEntrySaveResult With {.EsalID = esalId, .QaidID = qaidId, .DocumentType = d.SheetId, .DocumentNo = Convert.ToString(current.Rows(0)("DocumentNo"), System.Globalization.CultureInfo.InvariantCulture)}
     End Function
 
     Private Shared Function HasCurrencyEsalCharges(ByVal c As SqlConnection, ByVal tx As SqlTransaction, ByVal esalId As Integer, ByVal sheetId As Integer) As Boolean

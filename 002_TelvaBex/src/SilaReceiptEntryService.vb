@@ -302,7 +302,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Return False
     End Function
 
-    Private Shared Function AnswerIsOtherSide(draft As SilaReceiptEntryDraft, side As String, phrase As String, logContext As SilaAiLogContext) As Boolean
+    Private Shared Function AnswerIsOtherSide(draft As VelratoReceiptEntryDraft, side As String, phrase As String, logContext As SilaAiLogContext) As Boolean
         If draft Is Nothing OrElse String.IsNullOrWhiteSpace(phrase) Then Return False
 
         Dim resolvingCredit = String.Equals(side, "credit", StringComparison.OrdinalIgnoreCase)
@@ -325,7 +325,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Return resolution IsNot Nothing AndAlso resolution.ResolvedAccount IsNot Nothing AndAlso resolution.ResolvedAccount.TreeId = otherTreeId
     End Function
 
-    Private Shared Function SameSideMessage(draft As SilaReceiptEntryDraft, side As String) As String
+    Private Shared Function SameSideMessage(draft As VelratoReceiptEntryDraft, side As String) As String
         Dim resolvingCredit = String.Equals(side, "credit", StringComparison.OrdinalIgnoreCase)
         ' In a payment, the credit side is the cash box or bank and the debit side is the
         ' recipient. In a receipt the sides are the other way round.
@@ -335,9 +335,9 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Return If(resolvingCredit, "هذا هو حساب الخزينة/المصرف نفسه؛ من الدافع؟", "هذا هو حساب الدافع نفسه؛ في أي خزينة أو مصرف يُقبض؟")
     End Function
 
-    Private Shared Function BuildDraftFromText(chatId As Long, userText As String, logContext As SilaAiLogContext) As SilaReceiptEntryDraft
+    Private Shared Function BuildDraftFromText(chatId As Long, userText As String, logContext As SilaAiLogContext) As VelratoReceiptEntryDraft
         ' ReceiptKind is detected from the full, unmodified text.
-        Dim draft As New SilaReceiptEntryDraft() With {
+        Dim draft As New VelratoReceiptEntryDraft() With {
             .ChatId = chatId,
             .OriginalText = userText,
             .ReceiptKind = DetectReceiptKind(userText),
@@ -353,7 +353,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Return draft
     End Function
 
-    Private Shared Function ContinueDraft(chatId As Long, draft As SilaReceiptEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function ContinueDraft(chatId As Long, draft As VelratoReceiptEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
         If draft Is Nothing Then Return SilaProcessResult.CreateFailure("تعذر تجهيز مسودة الإيصال.", "")
 
         ' ChatId is reset from the caller so that the draft always belongs to the current chat.
@@ -398,11 +398,11 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Return SilaProcessResult.CreateNeedUserPick(message, keyboard, confirmationSession)
     End Function
 
-    Private Shared Function EnsureSheetResolved(chatId As Long, draft As SilaReceiptEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function EnsureSheetResolved(chatId As Long, draft As VelratoReceiptEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
         ' A sheet already set, whether picked earlier or applied once, is never re-resolved.
         If draft.SheetId > 0 Then Return Nothing
 
-        Dim options As List(Of SilaSuggestionOption) = Nothing
+        Dim options As List(Of VelratoSuggestionOption) = Nothing
 
         If draft.ReceiptKind <> "" Then
             Dim kindRes = SilaSheetResolver.ResolveReceiptBookType(draft.ReceiptKind, draft.OriginalText, logContext)
@@ -449,7 +449,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Return SilaProcessResult.CreateNeedUserPick("اختر نوع الإيصال/الدفتر.", keyboard, session)
     End Function
 
-    Private Shared Function PickCanonicalSheet(options As List(Of SilaSuggestionOption), draft As SilaReceiptEntryDraft, logContext As SilaAiLogContext) As SilaReceiptSheetInfo
+    Private Shared Function PickCanonicalSheet(options As List(Of VelratoSuggestionOption), draft As VelratoReceiptEntryDraft, logContext As SilaAiLogContext) As SilaReceiptSheetInfo
         ' Auto-picking applies only when there is a real choice between at least two options.
         If options Is Nothing OrElse options.Count < 2 OrElse draft Is Nothing Then Return Nothing
 
@@ -470,7 +470,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 
         ' The probe draft carries only the sheet fields, so the side rules can be checked without
         ' touching the real draft.
-        Dim probe As New SilaReceiptEntryDraft() With {.SheetId = match.SheetId, .SheetName = match.SheetName, .FormTypeNumber = match.DocumentType, .ReceiptKind = draft.ReceiptKind}
+        Dim probe As New VelratoReceiptEntryDraft() With {.SheetId = match.SheetId, .SheetName = match.SheetName, .FormTypeNumber = match.DocumentType, .ReceiptKind = draft.ReceiptKind}
         For Each sideInfo In New Tuple(Of String, Integer)() {Tuple.Create("credit", draft.PresetCreditAccountId), Tuple.Create("debit", draft.PresetDebitAccountId)}
             If sideInfo.Item2 <= 0 Then Continue For
             Dim account = LoadAccountById(sideInfo.Item2, logContext)
@@ -482,7 +482,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Return match
     End Function
 
-    Private Shared Sub ApplySheet(draft As SilaReceiptEntryDraft, sheet As SilaReceiptSheetInfo, logContext As SilaAiLogContext)
+    Private Shared Sub ApplySheet(draft As VelratoReceiptEntryDraft, sheet As SilaReceiptSheetInfo, logContext As SilaAiLogContext)
         draft.SheetId = sheet.SheetId
         draft.SheetName = sheet.SheetName
         draft.SheetTblNoName = sheet.TblNoName

@@ -1,5 +1,5 @@
 Public Class SilaReceiptImportDraft
-    Inherits SilaReceiptEntryDraft
+    Inherits VelratoReceiptEntryDraft
 
     ''' <summary>
     ''' Nothing means no document date was supplied; DocumentNo defaults to empty rather than

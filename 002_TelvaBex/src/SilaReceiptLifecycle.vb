@@ -52,7 +52,7 @@ Public NotInheritable Class SilaReceiptLifecycle
                        OrElse Convert.ToInt64(reader("QaidDon")) <> 0L Then Throw New DBConcurrencyException(
                         "تغيرت حالة الإيصال. أعد تحميله قبل التعديل.")
                     Dim permission = SilaPermissionCatalog.ReceiptPermissionKey(kind, "EditDraft")
-                    Dim ownerContext As New SilaPermissionContext With {.SheetID = sheet, .OwnerUserNo = Convert.ToInt64(reader("SaveUser"))}
+                    Dim ownerContext As New VelratoPermissionContext With {.SheetID = sheet, .OwnerUserNo = Convert.ToInt64(reader("SaveUser"))}
                     If permission <> "" Then ownerContext.ResourceKey = SilaPermissionCatalog.Find(permission).ResourceKey
                     ' An empty key means the kind has no draft-edit permission, so editing is
                     ' refused; Find is only called with a non-empty key.
@@ -237,7 +237,7 @@ Public NotInheritable Class SilaReceiptLifecycle
     ' toolbar menu and eventual click are deliberately separate moments.
     Friend Shared Sub ChangeState(source As String, receipt As Long, sheet As Long, kind As Long, expected As Long, actor As Long, baseCurrency As Long, identity As String, Optional unlockFirst As Boolean = False)
         Dim permission = SilaPermissionCatalog.ReceiptPermissionKey(kind, If(expected = 1, "Approve", "Cancel"))
-        Dim authorize As Func(Of SilaPermissionContext, Boolean) =
+        Dim authorize As Func(Of VelratoPermissionContext, Boolean) =
             Function(context)
                 ' ChangeState captured the connection string, user and permission identity before
                 ' going to a worker thread. Authorization fails if any of them changed since, so a
@@ -270,7 +270,7 @@ Public NotInheritable Class SilaReceiptLifecycle
     ' All lifecycle mutations live here.  The caller owns connection/transaction,
     ' and authorization executes only after all waiting-state/ownership checks have
     ' read the locked source rows, so the actual acting editor is known.
-    Friend Shared Sub TransitionWithin(connection As SqlClient.SqlConnection, transaction As SqlClient.SqlTransaction, receipt As Long, sheet As Long, kind As Long, expected As Long, actor As Long, baseCurrency As Long, authorize As Func(Of SilaPermissionContext, Boolean))
+    Friend Shared Sub TransitionWithin(connection As SqlClient.SqlConnection, transaction As SqlClient.SqlTransaction, receipt As Long, sheet As Long, kind As Long, expected As Long, actor As Long, baseCurrency As Long, authorize As Func(Of VelratoPermissionContext, Boolean))
         ' expected must be 0 or 1 because the new state is computed as 1 - expected.
         If receipt <= 0 OrElse sheet <= 0 OrElse (expected <> 0 AndAlso expected <> 1) Then Throw New ArgumentException("هوية الإيصال أو حالته غير صحيحة.")
         SilaStoreRepository.DemandWritable(connection, transaction)
@@ -279,7 +279,7 @@ Public NotInheritable Class SilaReceiptLifecycle
         ' fails at once while another session holds the BeginEdit lease on this receipt, so a
         ' receipt open for editing cannot change state under its editor.
         LockReceipt(connection, transaction, receipt, sheet)
-        Dim source As DataRow, permissionContext As SilaPermissionContext, permission As String, qaidId As Long
+        Dim source As DataRow, permissionContext As VelratoPermissionContext, permission As String, qaidId As Long
         ' UPDLOCK,HOLDLOCK keep the receipt and header rows locked until commit, so the checks
         ' below still hold when the UPDATE runs.
         Using command As New SqlClient.SqlCommand("SELECT e.QaidID,e.DocumentWait,e.SaveUser,q.QaidDon,s.DocumentType Kind FROM dbo.TblEsal e WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblSheet s ON s.SheetID=e.DocumentType JOIN dbo.TblQaidNo q WITH(UPDLOCK,HOLDLOCK) ON q.QaidID=e.QaidID AND q.DocumentID=e.EsalID AND q.DocumentType=e.DocumentType WHERE e.EsalID=@id AND e.DocumentType=@sheet AND ISNULL(e.Del,0)<>1 AND ISNULL(q.Del,0)<>1", connection, transaction)
@@ -324,7 +324,7 @@ Public NotInheritable Class SilaReceiptLifecycle
         ' UnlockReceiptWithin first.
         If OBJ.ToDec(source("QaidDon")) <> 0 Then Throw New InvalidOperationException("فك قفل المستند قبل تغيير حالته.")
         ' The owner is the receipt's SaveUser from the locked row, not the acting user.
-        permissionContext = New SilaPermissionContext With {.SheetID = sheet, .OwnerUserNo = CLng(OBJ.ToDec(source("SaveUser")))}
+        permissionContext = New VelratoPermissionContext With {.SheetID = sheet, .OwnerUserNo = CLng(OBJ.ToDec(source("SaveUser")))}
         permission = SilaPermissionCatalog.ReceiptPermissionKey(kind, If(expected = 1, "Approve", "Cancel"))
         If permission <> "" Then permissionContext.ResourceKey = SilaPermissionCatalog.Find(permission).ResourceKey
         ' A missing authorize delegate denies rather than skips the check.

@@ -40,7 +40,7 @@ Friend NotInheritable Class SilaReceiptsProvider
     ''' two-column probe, and the amount measures under the same amount right. If the two drift,
     ''' the studio offers fields the query never returns.
     ''' </summary>
-    Public Overrides Function Describe(ByVal ctx As SilaReportStudioContext) As SilaReportDatasetMetadata
+    Public Overrides Function Describe(ByVal ctx As VelratoReportStudioContext) As SilaReportDatasetMetadata
         Dim metadata As New SilaReportDatasetMetadata() With {
             .DatasetId = Id,
             .Title = "سندات القبض والدفع العادية",
@@ -86,7 +86,7 @@ Friend NotInheritable Class SilaReceiptsProvider
         Return metadata
     End Function
 
-    Public Overrides Function Load(ByVal ctx As SilaReportStudioContext, ByVal definition As SilaReportDefinition, ByVal resolvedPeriod As KeyValuePair(Of Date, Date), ByVal token As CancellationToken, ByVal errors As List(Of String)) As SilaReportProviderResult
+    Public Overrides Function Load(ByVal ctx As VelratoReportStudioContext, ByVal definition As VelratoReportDefinition, ByVal resolvedPeriod As KeyValuePair(Of Date, Date), ByVal token As CancellationToken, ByVal errors As List(Of String)) As SilaReportProviderResult
         ' The report right is checked before any parameter is read, so a user without it gets
         ' Denied, never Invalid.
         If Not ctx.ReportAllowed(ReportFlag) Then Return SilaReportProviderResult.Failed(SilaReportProviderState.Denied, "لا تملك صلاحية تقارير حركة السندات.")
@@ -99,10 +99,10 @@ Friend NotInheritable Class SilaReceiptsProvider
             dtFrom = resolvedPeriod.Key
             dtTo = resolvedPeriod.Value
         Else
-            dtFrom = SilaReportDefinition.StrictDate(definition.Params, "date_from", errors)
-            dtTo = SilaReportDefinition.StrictDate(definition.Params, "date_to", errors)
+            dtFrom = VelratoReportDefinition.StrictDate(definition.Params, "date_from", errors)
+            dtTo = VelratoReportDefinition.StrictDate(definition.Params, "date_to", errors)
         End If
-        Dim branchId = SilaReportDefinition.StrictLong(definition.Params, "branch_id", errors)
+        Dim branchId = VelratoReportDefinition.StrictLong(definition.Params, "branch_id", errors)
         ' Parse errors from all parameters are collected first, so one Invalid result lists
         ' every bad value joined with " | ".
         If errors.Count > 0 Then Return SilaReportProviderResult.Failed(SilaReportProviderState.Invalid, String.Join(" | ", errors))

@@ -41,11 +41,11 @@ Public NotInheritable Class SilaReceiptsWorkspaceDashboardProvider
         Return SilaReceiptsWorkspaceDataService.LoadAllowedSheetsAsync(_documentTypes, cancellationToken)
     End Function
 
-    Public Function LoadAnalyticsAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceDashboardSnapshot) Implements ISilaWorkspaceDashboardProvider.LoadAnalyticsAsync
+    Public Function LoadAnalyticsAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot) Implements ISilaWorkspaceDashboardProvider.LoadAnalyticsAsync
         Return SilaReceiptsWorkspaceDataService.LoadAnalyticsAsync(context, cancellationToken)
     End Function
 
-    Public Function LoadMovementPageAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage) Implements ISilaWorkspaceDashboardProvider.LoadMovementPageAsync
+    Public Function LoadMovementPageAsync(context As SilaWorkspaceDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage) Implements ISilaWorkspaceDashboardProvider.LoadMovementPageAsync
         Return SilaReceiptsWorkspaceDataService.LoadMovementPageAsync(context, cancellationToken)
     End Function
 End Class

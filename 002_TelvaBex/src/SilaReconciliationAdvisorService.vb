@@ -65,7 +65,7 @@ Public NotInheritable Class SilaReconciliationAdvisorService
             Return New SilaAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = "أحتاج اسم الخزينة للتحليل. مثال: الخزينة الرئيسية رصيدها الفعلي 1000 حلل الفرق."}
         End If
 
-        Dim resolution = SilaTreeResolver.Resolve(New SilaEntityRef("account") With {.Text = cashText}, "account", logContext)
+        Dim resolution = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = cashText}, "account", logContext)
         If resolution Is Nothing OrElse Not resolution.IsResolved Then
             Return New SilaAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = BuildNotResolvedMessage("الخزينة", cashText, resolution)}
         End If
@@ -135,7 +135,7 @@ Public NotInheritable Class SilaReconciliationAdvisorService
             Return New SilaAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = "أحتاج الصنف للجرد المقترح. اكتب رقم الصنف أو اسمه مع الكمية الفعلية."}
         End If
 
-        Dim itemResolution = SilaItemResolver.Resolve(New SilaEntityRef("item") With {.Text = itemText}, logContext)
+        Dim itemResolution = SilaItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = itemText}, logContext)
         If itemResolution Is Nothing OrElse Not itemResolution.IsResolved Then
             Return New SilaAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = BuildNotResolvedMessage("الصنف", itemText, itemResolution)}
         End If
@@ -147,7 +147,7 @@ Public NotInheritable Class SilaReconciliationAdvisorService
         Dim storeId As Integer = 0
         Dim storeName As String = ""
         If storeText <> "" Then
-            Dim storeResolution = SilaStoreResolver.Resolve(New SilaEntityRef("store") With {.Text = storeText}, logContext)
+            Dim storeResolution = SilaStoreResolver.Resolve(New VelratoEntityRef("store") With {.Text = storeText}, logContext)
             If storeResolution IsNot Nothing AndAlso storeResolution.IsResolved Then
                 storeId = storeResolution.ResolvedEntity.Id.Value
                 storeName = storeResolution.ResolvedEntity.Name
@@ -279,7 +279,7 @@ WHERE i.ItemID = @item_id
     Private Shared Function ResolveAdjustmentAccountLabel(logContext As SilaAiLogContext) As String
         Dim candidates() As String = {"عجز وفائض الخزينة", "فروقات نقدية", "فروقات الصندوق", "عجز الخزينة", "فائض الخزينة"}
         For Each candidate In candidates
-            Dim resolution = SilaTreeResolver.Resolve(New SilaEntityRef("account") With {.Text = candidate}, "account", logContext)
+            Dim resolution = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = candidate}, "account", logContext)
             If resolution IsNot Nothing AndAlso resolution.IsResolved Then
                 Return resolution.ResolvedEntity.Code & " - " & resolution.ResolvedEntity.Name
             End If
@@ -299,7 +299,7 @@ WHERE i.ItemID = @item_id
             sb.AppendLine()
             sb.AppendLine("اقتراحات قريبة:")
             Dim shown As Integer = 0
-            For Each opt As SilaSuggestionOption In resolution.Suggestions
+            For Each opt As VelratoSuggestionOption In resolution.Suggestions
                 If opt IsNot Nothing Then
                     sb.AppendLine("- " & If(opt.SecondaryLabel, opt.EntityId.ToString(CultureInfo.InvariantCulture)) & " - " & opt.Label)
                     shown += 1

@@ -47,7 +47,7 @@ Public NotInheritable Class SilaReferenceSchemaResult
 
     Public ReadOnly Property Warnings As New List(Of String)()
 
-    Friend Property Model As SilaReferenceModel
+    Friend Property Model As VelratoReferenceModel
 End Class
 
 '-----------------------------------------------------------------------------------------------------

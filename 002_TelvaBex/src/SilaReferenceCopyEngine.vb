@@ -19,7 +19,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
         New String() {"text", "ntext", "image", "xml", "geography", "geometry", "hierarchyid", "sql_variant", "timestamp"})
 
     Public Shared Function Refresh(sourceConnectionString As String, targetConnectionString As String,
-                                   options As SilaReferenceOptions) As SilaReferenceRefreshResult
+                                   options As SilaReferenceOptions) As VelratoReferenceRefreshResult
         ' Null options mean defaults.
         Dim o As SilaReferenceOptions = If(options, New SilaReferenceOptions())
         Dim r As New RefreshRun(sourceConnectionString, targetConnectionString, o)
@@ -33,11 +33,11 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
         Private ReadOnly _srcCs As String
         Private ReadOnly _tgtCs As String
         Private ReadOnly _opt As SilaReferenceOptions
-        Private _policy As SilaReferencePolicy
-        Public ReadOnly Res As New SilaReferenceRefreshResult()
+        Private _policy As VelratoReferencePolicy
+        Public ReadOnly Res As New VelratoReferenceRefreshResult()
 
-        Private _src As SilaReferenceDb
-        Private _tgt As SilaReferenceDb
+        Private _src As VelratoReferenceDb
+        Private _tgt As VelratoReferenceDb
         Private _plans As New List(Of RefTablePlan)()
         Private _snapshot As Boolean
         Private _targetCollation As String = String.Empty
@@ -60,7 +60,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             _sw = Stopwatch.StartNew()
             _started = DateTime.UtcNow
             Try
-                _policy = If(_opt.Policy, SilaReferencePolicy.Load())
+                _policy = If(_opt.Policy, VelratoReferencePolicy.Load())
 
                 ' make sure the target is a reference copy, then open and lock it
                 EnsureReference()
@@ -141,7 +141,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
                 Dim message As String = Res.Status.ToString() & If(Res.Message.Length > 0, ": " & Res.Message, String.Empty)
                 ' This uses a separate short session with a 30 second timeout rather than _tgt,
                 ' and passes no cancellation token.
-                Using db As SilaReferenceDb = SilaReferenceCatalog.OpenEngineSession(_tgtCs, _opt.ApplicationName, Nothing, 30)
+                Using db As VelratoReferenceDb = SilaReferenceCatalog.OpenEngineSession(_tgtCs, _opt.ApplicationName, Nothing, 30)
                     db.NonQuery("UPDATE sila_ref.Catalog SET LastError = @e, LastRefreshStartedUtc = @s, TablesFailed = @f WHERE Id = 1", 0,
                                  New SqlClient.SqlParameter("@e", SqlDbType.NVarChar, -1) With {.Value = message},
                                  New SqlClient.SqlParameter("@s", SqlDbType.DateTime2) With {.Value = _started},
@@ -163,7 +163,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             Dim referenced As Boolean = False
             Dim dbName As String = String.Empty
             Try
-                Using t As SilaReferenceDb = SilaReferenceDb.Open(_tgtCs, _opt.ApplicationName, _opt.Token,
+                Using t As VelratoReferenceDb = VelratoReferenceDb.Open(_tgtCs, _opt.ApplicationName, _opt.Token,
                                _opt.CommandTimeoutSeconds, Nothing, False)
                     dbName = Convert.ToString(t.Scalar("SELECT DB_NAME()"), CultureInfo.InvariantCulture)
                     If t.Scalar("SELECT OBJECT_ID(N'sila_ref.Meta')") IsNot Nothing Then
@@ -238,7 +238,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
 
         Private Sub OpenSource()
             Try
-                _src = SilaReferenceDb.Open(_srcCs, _opt.ApplicationName, _opt.Token, _opt.CommandTimeoutSeconds,
+                _src = VelratoReferenceDb.Open(_srcCs, _opt.ApplicationName, _opt.Token, _opt.CommandTimeoutSeconds,
                                             _opt.SourceObserver, True)
             Catch ocex As OperationCanceledException
                 Throw
@@ -409,7 +409,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
         Private Sub ApplyGuardNow()
             If Not _opt.ApplyGuard Then Return
             ' anything the guard refuses stops the run
-            Dim g As New SilaReferenceGuardResult()
+            Dim g As New VelratoReferenceGuardResult()
             SilaReferenceGuard.ApplyOn(_tgt, _policy, g)
             Res.Guard = g
             ' A status still Unset means the guard refused nothing.
@@ -419,7 +419,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
         End Sub
 
         Private Sub BuildAndStorePlan(sr As SilaReferenceSchemaResult)
-            Dim model As SilaReferenceModel = sr.Model
+            Dim model As VelratoReferenceModel = sr.Model
             Dim plans As New List(Of RefTablePlan)()
             Dim secretProblems As New List(Of String)()
             Dim ordinal As Integer = 0

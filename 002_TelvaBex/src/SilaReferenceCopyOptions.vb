@@ -28,7 +28,7 @@ Public NotInheritable Class SilaReferenceOptions
     Public Property TestHook As Action(Of String, Long)
     Public Property ApplicationName As String = "SilaReferenceCopy"
 
-    Public Property Policy As SilaReferencePolicy
+    Public Property Policy As VelratoReferencePolicy
     Public Property AttachmentsEnabled As Boolean
     Public Property ConsistencyRequest As SilaReferenceConsistencyRequest = SilaReferenceConsistencyRequest.Auto
     Public Property MaxPasses As Integer = 4

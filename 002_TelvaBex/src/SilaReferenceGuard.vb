@@ -82,11 +82,11 @@ Public NotInheritable Class SilaReferenceGuard
         Return text.Replace(Chr(13) & Chr(10), Chr(10)).Trim()
     End Function
 
-    Public Shared Function Apply(ByVal targetConnectionString As String, ByVal policy As SilaReferencePolicy,
-                                 ByVal token As CancellationToken) As SilaReferenceGuardResult
-        Dim r As New SilaReferenceGuardResult()
+    Public Shared Function Apply(ByVal targetConnectionString As String, ByVal policy As VelratoReferencePolicy,
+                                 ByVal token As CancellationToken) As VelratoReferenceGuardResult
+        Dim r As New VelratoReferenceGuardResult()
         Try
-            Using db As SilaReferenceDb = SilaReferenceCatalog.OpenEngineSession(targetConnectionString, "SilaReferenceCopy", token, 300)
+            Using db As VelratoReferenceDb = SilaReferenceCatalog.OpenEngineSession(targetConnectionString, "SilaReferenceCopy", token, 300)
                 ApplyOn(db, policy, r)
             End Using
         Catch ex As OperationCanceledException
@@ -98,8 +98,8 @@ Public NotInheritable Class SilaReferenceGuard
         Return r
     End Function
 
-    Friend Shared Sub ApplyOn(ByVal db As SilaReferenceDb, ByVal policy As SilaReferencePolicy,
-                              ByVal r As SilaReferenceGuardResult)
+    Friend Shared Sub ApplyOn(ByVal db As VelratoReferenceDb, ByVal policy As VelratoReferencePolicy,
+                              ByVal r As VelratoReferenceGuardResult)
         ' Without a key this is not a reference copy, and nothing in it is touched.
         Dim keyHex As String = SilaReferenceCatalog.ReadGuardKey(db)
         If String.IsNullOrEmpty(keyHex) Then
@@ -187,10 +187,10 @@ Public NotInheritable Class SilaReferenceGuard
         r.Notes.Add("Cannot stop: sysadmin/db_owner disabling triggers or reading the key, TRUNCATE TABLE, bulk insert without FIRE_TRIGGERS, ALTER DATABASE / RESTORE.")
     End Sub
 
-    Public Shared Function Remove(ByVal targetConnectionString As String, ByVal token As CancellationToken) As SilaReferenceGuardResult
-        Dim r As New SilaReferenceGuardResult()
+    Public Shared Function Remove(ByVal targetConnectionString As String, ByVal token As CancellationToken) As VelratoReferenceGuardResult
+        Dim r As New VelratoReferenceGuardResult()
         Try
-            Using db As SilaReferenceDb = SilaReferenceCatalog.OpenEngineSession(targetConnectionString, "SilaReferenceCopy", token, 300)
+            Using db As VelratoReferenceDb = SilaReferenceCatalog.OpenEngineSession(targetConnectionString, "SilaReferenceCopy", token, 300)
                 ' All prefixed triggers are dropped whatever the policy says. The DDL trigger
                 ' goes last, so it still covers the table trigger drops before it.
                 Dim triggers As DataTable = db.FillTable(
@@ -219,13 +219,13 @@ Public NotInheritable Class SilaReferenceGuard
     ''' Proves the guard by trying writes. Every probe is rolled back and no row can be left behind. A probe on a guarded
     ''' table must be refused with the fixed error number, otherwise it is reported as a failure.
     ''' </summary>
-    Public Shared Function Verify(ByVal targetConnectionString As String, ByVal policy As SilaReferencePolicy,
-                                  ByVal token As CancellationToken) As SilaReferenceGuardVerifyResult
-        Dim r As New SilaReferenceGuardVerifyResult()
+    Public Shared Function Verify(ByVal targetConnectionString As String, ByVal policy As VelratoReferencePolicy,
+                                  ByVal token As CancellationToken) As VelratoReferenceGuardVerifyResult
+        Dim r As New VelratoReferenceGuardVerifyResult()
         Try
             ' Guarded writes are refused only if this session does not carry the key.
             ' Otherwise every guarded probe is reported as a failure.
-            Using db As SilaReferenceDb = SilaReferenceDb.Open(targetConnectionString, "SilaReferenceVerify", token, 300, Nothing, False)
+            Using db As VelratoReferenceDb = VelratoReferenceDb.Open(targetConnectionString, "SilaReferenceVerify", token, 300, Nothing, False)
                 Dim ds As DataSet = db.FillSet(
                     "SELECT s.name AS sch, t.name AS tbl, t.object_id AS oid " &
                     "FROM sys.tables t JOIN sys.schemas s ON s.schema_id = t.schema_id " &
@@ -369,7 +369,7 @@ Public NotInheritable Class SilaReferenceGuard
         Return statements
     End Function
 
-    Private Shared Function RunProbe(ByVal db As SilaReferenceDb, ByVal statement As String) As Integer
+    Private Shared Function RunProbe(ByVal db As VelratoReferenceDb, ByVal statement As String) As Integer
         Try
             ' Any open transaction is rolled back first, and the probe runs in its own
             ' transaction that is always rolled back. A return of 0 means the statement ran

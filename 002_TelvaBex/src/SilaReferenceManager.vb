@@ -804,7 +804,7 @@ Public NotInheritable Class SilaReferenceManager
         Public EstimateMb As Long
     End Class
 
-    Private Shared Function ReadSource(companyConnectionString As String, policy As SilaReferencePolicy,
+    Private Shared Function ReadSource(companyConnectionString As String, policy As VelratoReferencePolicy,
                                        token As CancellationToken) As SourceInfo
         token.ThrowIfCancellationRequested()
         Dim b As New SqlClient.SqlConnectionStringBuilder(companyConnectionString)
@@ -923,7 +923,7 @@ Public NotInheritable Class SilaReferenceManager
         Public NeededMb As Long
         Public FreeMb As Long
         Public AlreadyReady As Boolean
-        Public Resolution As SilaLocalEngineResolution
+        Public Resolution As VelratoLocalEngineResolution
     End Class
 
     ''' <summary>
@@ -1181,7 +1181,7 @@ Public NotInheritable Class SilaReferenceManager
             targetCs = MasterCs(instanceServer)
             engineText = "instance:" & p.InstanceName
         Else
-            Dim install As SilaLocalEngineInstallResult = Nothing
+            Dim install As VelratoLocalEngineInstallResult = Nothing
             If p.Kind = "install" Then
                 Report(progress, "install")
                 install = Env.Install(Sub(line) Report(progress, "install", , line), token)
@@ -1223,7 +1223,7 @@ Public NotInheritable Class SilaReferenceManager
             ' An install that already brought up a working instance is reused. Otherwise the
             ' instance is ensured here, which also covers the plain "localdb" kind where
             ' nothing was installed.
-            Dim ensured As SilaLocalEngineInstanceResult = If(install IsNot Nothing AndAlso install.Instance IsNot Nothing AndAlso install.Instance.Ok,
+            Dim ensured As VelratoLocalEngineInstanceResult = If(install IsNot Nothing AndAlso install.Instance IsNot Nothing AndAlso install.Instance.Ok,
                                                               install.Instance, Nothing)
             If ensured Is Nothing Then
                 Report(progress, "engine")
@@ -1426,7 +1426,7 @@ Public NotInheritable Class SilaReferenceManager
     ''' <summary>
     ''' Used only by Enable. RefreshWork maps the same statuses to its own refresh wording.
     ''' </summary>
-    Private Shared Function CopyFailure(copy As SilaReferenceRefreshResult) As SilaReferenceManagerResult
+    Private Shared Function CopyFailure(copy As VelratoReferenceRefreshResult) As SilaReferenceManagerResult
         Dim text = copy.Status.ToString() & If(copy.Message.Length > 0, " " & copy.Message, String.Empty)
         Select Case copy.Status
             Case SilaReferenceStatus.Cancelled
@@ -1602,7 +1602,7 @@ Public NotInheritable Class SilaReferenceManager
     ''' lock or an error never changes the cycle's result.</summary>
     ''' <param name="deviceKey">The device's key on the server; the
     ''' server note is sent only when it is present.</param>
-    Friend Shared Sub AfterCycle(storeFolder As String, status As SilaOfflineRunnerStatus, mode As String,
+    Friend Shared Sub AfterCycle(storeFolder As String, status As VelratoOfflineRunnerStatus, mode As String,
                                  connection As Func(Of String), trace As Action(Of String),
                                  token As CancellationToken, Optional deviceKey As String = Nothing)
         ' AfterCycleCore runs first so that a removal on a stopped computer has already
@@ -1625,7 +1625,7 @@ Public NotInheritable Class SilaReferenceManager
         End Try
     End Sub
 
-    Private Shared Sub AfterCycleCore(storeFolder As String, status As SilaOfflineRunnerStatus, mode As String,
+    Private Shared Sub AfterCycleCore(storeFolder As String, status As VelratoOfflineRunnerStatus, mode As String,
                                  connection As Func(Of String), trace As Action(Of String),
                                  token As CancellationToken)
         Try

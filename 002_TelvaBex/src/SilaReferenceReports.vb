@@ -27,7 +27,7 @@ Public NotInheritable Class SilaReferenceReports
     ''' Built once when the class is first used, so every caller shares the same entry instances;
     ''' changing an entry changes it for all later opens.
     ''' </summary>
-    Private Shared ReadOnly _entries As ReadOnlyCollection(Of SilaReferenceReportEntry) = Build()
+    Private Shared ReadOnly _entries As ReadOnlyCollection(Of VelratoReferenceReportEntry) = Build()
 
     ''' <summary>
     ''' Keys are held weakly, so a disposed grid view drops out without being kept alive by this
@@ -46,23 +46,23 @@ Public NotInheritable Class SilaReferenceReports
     End Sub
 
     ''' <summary>Every report, in catalogue order.</summary>
-    Public Shared ReadOnly Property All As ReadOnlyCollection(Of SilaReferenceReportEntry)
+    Public Shared ReadOnly Property All As ReadOnlyCollection(Of VelratoReferenceReportEntry)
         Get
             Return _entries
         End Get
     End Property
 
-    Private Shared Function Build() As ReadOnlyCollection(Of SilaReferenceReportEntry)
-        Dim list As New List(Of SilaReferenceReportEntry)
+    Private Shared Function Build() As ReadOnlyCollection(Of VelratoReferenceReportEntry)
+        Dim list As New List(Of VelratoReferenceReportEntry)
 
         ' ------------------------------------------------------------------ finance
-        list.Add(New SilaReferenceReportEntry() With {.Key = "BarTreeHaraka", .Caption = "تقرير كـشـف حسـاب", .Group = SilaReferenceReports.GroupFinance, .FormType = GetType(FrmTreeHaraka), .RibbonPage = "RibbonPageHesabat", .RibbonGroup = "RibbonPageGroup_HesabatReport", .WriteMembers = {"BtnSetFatoraType", "ReportActionBtnSetFatoraType", "BarSetPoint", "BarSetPointArchive", "SimpleButton1", "ReportActionSimpleButton1"}})
-        list.Add(New SilaReferenceReportEntry() With {.Key = "BarMezanAlmoraja", .Caption = "ميزان المراجعة", .Group = SilaReferenceReports.GroupFinance, .FormType = GetType(FrmMezanAlmoraja), .RibbonPage = "RibbonPageHesabat", .RibbonGroup = "RibbonPageGroup_HesabatReport"})
+        list.Add(New VelratoReferenceReportEntry() With {.Key = "BarTreeHaraka", .Caption = "تقرير كـشـف حسـاب", .Group = SilaReferenceReports.GroupFinance, .FormType = GetType(FrmTreeHaraka), .RibbonPage = "RibbonPageHesabat", .RibbonGroup = "RibbonPageGroup_HesabatReport", .WriteMembers = {"BtnSetFatoraType", "ReportActionBtnSetFatoraType", "BarSetPoint", "BarSetPointArchive", "SimpleButton1", "ReportActionSimpleButton1"}})
+        list.Add(New VelratoReferenceReportEntry() With {.Key = "BarMezanAlmoraja", .Caption = "ميزان المراجعة", .Group = SilaReferenceReports.GroupFinance, .FormType = GetType(FrmMezanAlmoraja), .RibbonPage = "RibbonPageHesabat", .RibbonGroup = "RibbonPageGroup_HesabatReport"})
 
-        list.Add(New SilaReferenceReportEntry() With {.Key = "BarTreeMelsavel", .Caption = "تقرير أرصدة الحسابات", .Group = SilaReferenceReports.GroupFinance, .FormType = GetType(FrmTreeMelsavel), .RibbonPage = "RibbonPageHesabat", .RibbonGroup = "RibbonPageGroup_HesabatReport", .WriteMembers = {"BtnSendSMS", "BtnSendWhatsApp"}})
+        list.Add(New VelratoReferenceReportEntry() With {.Key = "BarTreeMelsavel", .Caption = "تقرير أرصدة الحسابات", .Group = SilaReferenceReports.GroupFinance, .FormType = GetType(FrmTreeMelsavel), .RibbonPage = "RibbonPageHesabat", .RibbonGroup = "RibbonPageGroup_HesabatReport", .WriteMembers = {"BtnSendSMS", "BtnSendWhatsApp"}})
 
         ' ------------------------------------------------------------------ parties
-        list.Add(New SilaReferenceReportEntry() With {.Key = "BarTreeMelsavel_Madenon", .Caption = "تقرير ديون العملاء", .Group = SilaReferenceReports.GroupParties, .FormType = GetType(FrmTreeMelsavel), .RibbonPage = "RibbonPageHesabat", .RibbonGroup = "RibbonPageGroup_HesabatReport",
+        list.Add(New VelratoReferenceReportEntry() With {.Key = "BarTreeMelsavel_Madenon", .Caption = "تقرير ديون العملاء", .Group = SilaReferenceReports.GroupParties, .FormType = GetType(FrmTreeMelsavel), .RibbonPage = "RibbonPageHesabat", .RibbonGroup = "RibbonPageGroup_HesabatReport",
             .Prepare = Sub(f As Form)
                            ' Lock the tree to the customer tree.
                            Dim frm As FrmTreeMelsavel = f
@@ -74,7 +74,7 @@ Public NotInheritable Class SilaReferenceReports
                            frm.TreeName.Enabled = False
                        End Sub, .WriteMembers = {"BtnSendSMS", "BtnSendWhatsApp"}})
 
-        list.Add(New SilaReferenceReportEntry() With {.Key = "BarTreeMelsavel_Supplier", .Caption = "تقرير ديون الموردون", .Group = SilaReferenceReports.GroupParties, .FormType = GetType(FrmTreeMelsavel), .RibbonPage = "RibbonPageHesabat", .RibbonGroup = "RibbonPageGroup_HesabatReport",
+        list.Add(New VelratoReferenceReportEntry() With {.Key = "BarTreeMelsavel_Supplier", .Caption = "تقرير ديون الموردون", .Group = SilaReferenceReports.GroupParties, .FormType = GetType(FrmTreeMelsavel), .RibbonPage = "RibbonPageHesabat", .RibbonGroup = "RibbonPageGroup_HesabatReport",
             .Prepare = Sub(f As Form)
                            ' Lock the tree to the supplier tree.
                            Dim frm As FrmTreeMelsavel = f
@@ -85,7 +85,7 @@ Public NotInheritable Class SilaReferenceReports
                        End Sub, .WriteMembers = {"BtnSendSMS", "BtnSendWhatsApp"}})
 
         ' ---------------------------------------------------------------- treasury
-        list.Add(New SilaReferenceReportEntry() With {.Key = "BarTreeHarakaKhazena", .Caption = "تقرير كشف خزينة", .Group = SilaReferenceReports.GroupTreasury, .FormType = GetType(FrmTreeHaraka), .RibbonPage = "RibbonPageHesabat", .RibbonGroup = "RibbonPageGroup_HesabatReport",
+        list.Add(New VelratoReferenceReportEntry() With {.Key = "BarTreeHarakaKhazena", .Caption = "تقرير كشف خزينة", .Group = SilaReferenceReports.GroupTreasury, .FormType = GetType(FrmTreeHaraka), .RibbonPage = "RibbonPageHesabat", .RibbonGroup = "RibbonPageGroup_HesabatReport",
             .Prepare = Sub(f As Form)
                            ' Lock the root to the treasury tree.
                            Dim frm As FrmTreeHaraka = f
@@ -94,24 +94,24 @@ Public NotInheritable Class SilaReferenceReports
                        End Sub, .WriteMembers = {"BtnSetFatoraType", "ReportActionBtnSetFatoraType", "BarSetPoint", "BarSetPointArchive", "SimpleButton1", "ReportActionSimpleButton1"}})
 
         ' ------------------------------------------------------------------- stock
-        list.Add(New SilaReferenceReportEntry() With {.Key = "BarItemMelsavel", .Caption = "تقرير قيمة المخزون", .Group = SilaReferenceReports.GroupStock, .FormType = GetType(FrmMakhzonMelsavel), .RibbonPage = "RibbonPageAlmakhzon", .RibbonGroup = "RibbonPageGroup_MakhzonReports", .ReuseOpen = True, .WriteMembers = {"BarBarcodeCreator", "BarItem", "BarItemJard", "BarMakhzonHaraka", "BarItemHaraka"}})
+        list.Add(New VelratoReferenceReportEntry() With {.Key = "BarItemMelsavel", .Caption = "تقرير قيمة المخزون", .Group = SilaReferenceReports.GroupStock, .FormType = GetType(FrmMakhzonMelsavel), .RibbonPage = "RibbonPageAlmakhzon", .RibbonGroup = "RibbonPageGroup_MakhzonReports", .ReuseOpen = True, .WriteMembers = {"BarBarcodeCreator", "BarItem", "BarItemJard", "BarMakhzonHaraka", "BarItemHaraka"}})
         ' Menu command tags take effect only if the form exposes a GridView member named
         ' GridView1.
-        list.Add(New SilaReferenceReportEntry() With {.Key = "BarMakhzonHaraka", .Caption = "تقرير حركة المخزون", .Group = SilaReferenceReports.GroupStock, .FormType = GetType(FrmMakhzonHaraka), .RibbonPage = "RibbonPageAlmakhzon", .RibbonGroup = "RibbonPageGroup_MakhzonReports", .ReuseOpen = True, .WriteMembers = {"BtnManufacturingDemand", "BtnRefreshItemMelsavel", "ReportActionBtnRefreshItemMelsavel"}, .MenuCommandTags = {"ManufacturingDemandCommand"}})
+        list.Add(New VelratoReferenceReportEntry() With {.Key = "BarMakhzonHaraka", .Caption = "تقرير حركة المخزون", .Group = SilaReferenceReports.GroupStock, .FormType = GetType(FrmMakhzonHaraka), .RibbonPage = "RibbonPageAlmakhzon", .RibbonGroup = "RibbonPageGroup_MakhzonReports", .ReuseOpen = True, .WriteMembers = {"BtnManufacturingDemand", "BtnRefreshItemMelsavel", "ReportActionBtnRefreshItemMelsavel"}, .MenuCommandTags = {"ManufacturingDemandCommand"}})
 
-        list.Add(New SilaReferenceReportEntry() With {.Key = "BarItemHaraka", .Caption = "حـركـة صـنـف", .Group = SilaReferenceReports.GroupStock, .FormType = GetType(FrmItemHaraka), .RibbonPage = "RibbonPageAlmakhzon", .RibbonGroup = "RibbonPageGroup_MakhzonReports", .ReuseOpen = True})
+        list.Add(New VelratoReferenceReportEntry() With {.Key = "BarItemHaraka", .Caption = "حـركـة صـنـف", .Group = SilaReferenceReports.GroupStock, .FormType = GetType(FrmItemHaraka), .RibbonPage = "RibbonPageAlmakhzon", .RibbonGroup = "RibbonPageGroup_MakhzonReports", .ReuseOpen = True})
 
         ' ---------------------------------------------------------------- movement
         ' The grid context menu's manufacturing-demand command is removed while
         ' reference mode is active.
-        list.Add(New SilaReferenceReportEntry() With {.Key = "BarFatoraHaraka", .Caption = "تقرير حركة الفواتير", .Group = SilaReferenceReports.GroupMovement, .FormType = GetType(FrmFatoraHaraka), .RibbonPage = "RibbonPageAlmakhzon", .RibbonGroup = "RibbonPageGroup_MakhzonReports", .ReuseOpen = True, .MenuCommandTags = {"ManufacturingDemandCommand"}})
+        list.Add(New VelratoReferenceReportEntry() With {.Key = "BarFatoraHaraka", .Caption = "تقرير حركة الفواتير", .Group = SilaReferenceReports.GroupMovement, .FormType = GetType(FrmFatoraHaraka), .RibbonPage = "RibbonPageAlmakhzon", .RibbonGroup = "RibbonPageGroup_MakhzonReports", .ReuseOpen = True, .MenuCommandTags = {"ManufacturingDemandCommand"}})
 
-        list.Add(New SilaReferenceReportEntry() With {.Key = "BarEsalHaraka", .Caption = "تقرير حركة الإيصالات", .Group = SilaReferenceReports.GroupMovement, .FormType = GetType(FrmEsalHaraka), .RibbonPage = "RibbonPageAlEsalat", .RibbonGroup = "RibbonPageGroup_EsalReports", .ReuseOpen = True})
+        list.Add(New VelratoReferenceReportEntry() With {.Key = "BarEsalHaraka", .Caption = "تقرير حركة الإيصالات", .Group = SilaReferenceReports.GroupMovement, .FormType = GetType(FrmEsalHaraka), .RibbonPage = "RibbonPageAlEsalat", .RibbonGroup = "RibbonPageGroup_EsalReports", .ReuseOpen = True})
 
-        list.Add(New SilaReferenceReportEntry() With {.Key = "BarMojmalDakhl", .Caption = "تقرير أرباح الفواتير", .Group = SilaReferenceReports.GroupMovement, .FormType = GetType(FrmMojmalDakhl), .RibbonPage = "RibbonPageAlmakhzon", .RibbonGroup = "RibbonPageGroup_MakhzonReports", .ReuseOpen = True})
+        list.Add(New VelratoReferenceReportEntry() With {.Key = "BarMojmalDakhl", .Caption = "تقرير أرباح الفواتير", .Group = SilaReferenceReports.GroupMovement, .FormType = GetType(FrmMojmalDakhl), .RibbonPage = "RibbonPageAlmakhzon", .RibbonGroup = "RibbonPageGroup_MakhzonReports", .ReuseOpen = True})
 
         ' Wrapped read-only, so callers cannot add or remove reports from the catalogue.
-        Return New ReadOnlyCollection(Of SilaReferenceReportEntry)(list)
+        Return New ReadOnlyCollection(Of VelratoReferenceReportEntry)(list)
     End Function
 
     ''' <summary>The ordered, duplicate-free set of licence tags this surface reads --
@@ -142,10 +142,10 @@ Public NotInheritable Class SilaReferenceReports
         Return answers
     End Function
 
-    Public Shared Function Find(key As String) As SilaReferenceReportEntry
+    Public Shared Function Find(key As String) As VelratoReferenceReportEntry
         ' Blank or Nothing keys find nothing; matching is ordinal and case-sensitive.
         If String.IsNullOrWhiteSpace(key) Then Return Nothing
-        Return _entries.FirstOrDefault(Function(e As SilaReferenceReportEntry) String.Equals(e.Key, key, StringComparison.Ordinal))
+        Return _entries.FirstOrDefault(Function(e As VelratoReferenceReportEntry) String.Equals(e.Key, key, StringComparison.Ordinal))
     End Function
 
     Public Shared Function IsAllowedForm(formType As Type) As Boolean
@@ -159,7 +159,7 @@ Public NotInheritable Class SilaReferenceReports
 
     ''' <summary>Whether the report may be opened: availability, licence,
     ''' administrator, then the page / group / key access gates.</summary>
-    Public Shared Function CanOpen(entry As SilaReferenceReportEntry) As Boolean
+    Public Shared Function CanOpen(entry As VelratoReferenceReportEntry) As Boolean
         If entry Is Nothing Then Return False
         ' Checks run cheapest-first and any False stops the chain.
         If SilaReferenceMode.NeedsOnlineSignIn Then Return False
@@ -180,9 +180,9 @@ Public NotInheritable Class SilaReferenceReports
         End Try
     End Function
 
-    Public Shared Function Allowed() As List(Of SilaReferenceReportEntry)
+    Public Shared Function Allowed() As List(Of VelratoReferenceReportEntry)
         ' Re-evaluates every entry on each call, so the list follows current access state.
-        Return _entries.Where(Function(e As SilaReferenceReportEntry) CanOpen(e)).ToList()
+        Return _entries.Where(Function(e As VelratoReferenceReportEntry) CanOpen(e)).ToList()
     End Function
 
     ''' <summary>
@@ -245,7 +245,7 @@ Public NotInheritable Class SilaReferenceReports
     ''' <see cref="SilaReferenceReportEntry.MenuCommandTags"/> are removed from the
     ''' form's grid context menu.
     ''' </summary>
-    Friend Shared Sub ApplyWritePosture(entry As SilaReferenceReportEntry, frm As Form)
+    Friend Shared Sub ApplyWritePosture(entry As VelratoReferenceReportEntry, frm As Form)
         If entry Is Nothing OrElse frm Is Nothing OrElse frm.IsDisposed Then
             Return
         End If

@@ -41,7 +41,7 @@ Public NotInheritable Class SilaReferenceManagerResult
     Public Property Seconds As Double
 
     ''' <summary>نتيجة عملية التحديث إن وُجدت.</summary>
-    Public Property Refresh As SilaReferenceRefreshResult
+    Public Property Refresh As VelratoReferenceRefreshResult
 
     ''' <summary>صحيح إذا نجحت العملية.</summary>
     Public ReadOnly Property Ok As Boolean
@@ -130,15 +130,15 @@ End Class
 Public Class SilaReferenceEnvironment
 
     ''' <summary>بوابات المحرك.</summary>
-    Friend ReadOnly Engine As SilaLocalEngineSeams
+    Friend ReadOnly Engine As VelratoLocalEngineSeams
 
     ''' <summary>قاعدة تخصيص نسخة المهمة للمستخدمين.</summary>
-    Private _policy As SilaReferencePolicy
+    Private _policy As VelratoReferencePolicy
 
     ''' <summary>نسخة جاهزة بالبوابات الحقيقية.</summary>
     Public Sub New()
 
-        Engine = SilaLocalEngineSeams.CreateReal()
+        Engine = VelratoLocalEngineSeams.CreateReal()
 
     End Sub
 
@@ -147,7 +147,7 @@ Public Class SilaReferenceEnvironment
 
         ' These assignments run after CreateReal, so they override its instance name and root
         ' folder. The public constructor keeps the CreateReal values.
-        Engine = SilaLocalEngineSeams.CreateReal()
+        Engine = VelratoLocalEngineSeams.CreateReal()
         Engine.Options.InstanceName = instanceName
         Engine.Options.RootFolder = rootFolder
 
@@ -282,7 +282,7 @@ Public Class SilaReferenceEnvironment
     ''' <param name="companyDataSource">سيرفر الشركة.</param>
     ''' <param name="token">إيقاف.</param>
     ''' <returns>النسخة المختارة.</returns>
-    Public Overridable Function Resolve(ByVal companyDataSource As String, ByVal token As Threading.CancellationToken) As SilaLocalEngineResolution
+    Public Overridable Function Resolve(ByVal companyDataSource As String, ByVal token As Threading.CancellationToken) As VelratoLocalEngineResolution
 
         Return SilaReferenceLocalEngine.ResolveCore(Engine, companyDataSource, token)
 
@@ -290,14 +290,14 @@ Public Class SilaReferenceEnvironment
 
     ''' <summary>خطة تنصيب المحرك.</summary>
     ''' <returns>الخطة.</returns>
-    Public Overridable Function InstallPlan() As SilaLocalEnginePlan
+    Public Overridable Function InstallPlan() As VelratoLocalEnginePlan
 
         Dim package As SilaLocalDbPackage = SilaReferenceLocalEngineInstaller.PlannedPackage(Engine)
         ' When no package is planned, the plan carries only Published = False, and its size
         ' and version stay at their defaults.
-        If package Is Nothing Then Return New SilaLocalEnginePlan() With {.Published = False}
+        If package Is Nothing Then Return New VelratoLocalEnginePlan() With {.Published = False}
 
-        Return New SilaLocalEnginePlan() With {.Published = True, .SizeBytes = package.SizeBytes,
+        Return New VelratoLocalEnginePlan() With {.Published = True, .SizeBytes = package.SizeBytes,
                                                .LocalDbVersion = package.LocalDbVersion}
 
     End Function
@@ -306,7 +306,7 @@ Public Class SilaReferenceEnvironment
     ''' <param name="progress">تقدّم.</param>
     ''' <param name="token">إيقاف.</param>
     ''' <returns>نتيجة التنصيب.</returns>
-    Public Overridable Function Install(ByVal progress As Action(Of String), ByVal token As Threading.CancellationToken) As SilaLocalEngineInstallResult
+    Public Overridable Function Install(ByVal progress As Action(Of String), ByVal token As Threading.CancellationToken) As VelratoLocalEngineInstallResult
 
         Return SilaReferenceLocalEngineInstaller.InstallCore(Engine, progress, String.Empty, token)
 
@@ -315,7 +315,7 @@ Public Class SilaReferenceEnvironment
     ''' <summary>ضمان وجود نسخة المحرك.</summary>
     ''' <param name="token">إيقاف.</param>
     ''' <returns>النتيجة.</returns>
-    Public Overridable Function EnsureInstance(ByVal token As Threading.CancellationToken) As SilaLocalEngineInstanceResult
+    Public Overridable Function EnsureInstance(ByVal token As Threading.CancellationToken) As VelratoLocalEngineInstanceResult
 
         Return SilaReferenceLocalEngine.EnsureCore(Engine, token)
 
@@ -324,7 +324,7 @@ Public Class SilaReferenceEnvironment
     ''' <summary>إزالة نسخة المحرك.</summary>
     ''' <param name="token">إيقاف.</param>
     ''' <returns>النتيجة.</returns>
-    Public Overridable Function RemoveInstance(ByVal token As Threading.CancellationToken) As SilaLocalEngineResult
+    Public Overridable Function RemoveInstance(ByVal token As Threading.CancellationToken) As VelratoLocalEngineResult
 
         ' This uses the overridable InstanceName, so a subclass that overrides it changes
         ' which instance is removed.
@@ -349,11 +349,11 @@ Public Class SilaReferenceEnvironment
 
     ''' <summary>قاعدة تخصيص نسخة المهمة.</summary>
     ''' <returns>القاعدة.</returns>
-    Public Overridable Function Policy() As SilaReferencePolicy
+    Public Overridable Function Policy() As VelratoReferencePolicy
 
         ' The policy is loaded on the first call and reused for the life of this object. A
         ' later change to the stored policy is not seen by this instance.
-        If _policy Is Nothing Then _policy = SilaReferencePolicy.Load()
+        If _policy Is Nothing Then _policy = VelratoReferencePolicy.Load()
         Return _policy
 
     End Function

@@ -138,7 +138,7 @@ End Class
 ''' </summary>
 Public NotInheritable Class SilaReligiousPackageService
 
-    Private ReadOnly _stateStore As SilaReligiousDeviceStateStore
+    Private ReadOnly _stateStore As VelratoReligiousDeviceStateStore
     Private ReadOnly _publicKeys As IDictionary(Of String, String)
     Private ReadOnly _loader As ISilaReligiousPackageLoader
     Private ReadOnly _bootstrapPackagePath As String
@@ -152,7 +152,7 @@ Public NotInheritable Class SilaReligiousPackageService
     Private _companyContext As SilaReligiousCompanyContext
     Private Const MaximumManifestPeekBytes As Long = 2 * 1024 * 1024
 
-    Public Sub New(stateStore As SilaReligiousDeviceStateStore,
+    Public Sub New(stateStore As VelratoReligiousDeviceStateStore,
                    publicKeys As IDictionary(Of String, String),
                    loader As ISilaReligiousPackageLoader,
                    bootstrapPackagePath As String,
@@ -177,7 +177,7 @@ Public NotInheritable Class SilaReligiousPackageService
         _embeddedBootstrapFactory = embeddedBootstrapFactory
     End Sub
 
-    Public Sub New(stateStore As SilaReligiousDeviceStateStore,
+    Public Sub New(stateStore As VelratoReligiousDeviceStateStore,
                    publicKeys As IDictionary(Of String, String),
                    bootstrapPackagePath As String,
                    allowDevelopmentPackages As Boolean,

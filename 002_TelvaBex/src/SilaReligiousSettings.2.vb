@@ -24,8 +24,8 @@ Public NotInheritable Class SilaReligiousEffectiveSettings
     ''' <summary>
     ''' NotificationSound maps to SoundEnabled.
     ''' </summary>
-    Public Function ToNotificationPreferences() As SilaReligiousNotificationPreferences
-        Return New SilaReligiousNotificationPreferences With {
+    Public Function ToNotificationPreferences() As VelratoReligiousNotificationPreferences
+        Return New VelratoReligiousNotificationPreferences With {
             .PrayerNotifications = PrayerNotifications,
             .DailyContentNotifications = DailyContentNotifications,
             .OccasionNotifications = OccasionNotifications,

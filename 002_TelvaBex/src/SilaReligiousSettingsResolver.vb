@@ -7,10 +7,10 @@ Public NotInheritable Class SilaReligiousSettingsResolver
     ''' the device does not mute it. Sound needs both the company flag and the device flag.
     ''' </summary>
     Public Shared Function Resolve(company As SilaReligiousCompanySettings,
-                                   device As SilaReligiousDeviceState,
+                                   device As VelratoReligiousDeviceState,
                                    supportedCityCodes As IEnumerable(Of String)) As SilaReligiousEffectiveSettings
         company = If(company, New SilaReligiousCompanySettings())
-        device = If(device, New SilaReligiousDeviceState())
+        device = If(device, New VelratoReligiousDeviceState())
 
         Dim supported = New HashSet(Of String)((If(supportedCityCodes, Enumerable.Empty(Of String)())).
             Where(Function(item) Not String.IsNullOrWhiteSpace(item)).

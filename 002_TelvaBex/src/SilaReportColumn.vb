@@ -6,6 +6,6 @@ Public NotInheritable Class SilaReportColumn
     ''' </summary>
     Public Property Visible As Boolean = True
     Public Property Format As String
-    Public Property Expression As SilaReportExpression
+    Public Property Expression As VelratoReportExpression
     Public Property Bucket As String
 End Class

@@ -27,7 +27,7 @@ Friend NotInheritable Class SilaInvoiceHeadersProvider
         End Get
     End Property
 
-    Public Overrides Function Describe(ctx As SilaReportStudioContext) As SilaReportDatasetMetadata
+    Public Overrides Function Describe(ctx As VelratoReportStudioContext) As SilaReportDatasetMetadata
         Dim metadata As New SilaReportDatasetMetadata With {
             .DatasetId = Id,
             .Title = "رؤوس الفواتير",
@@ -88,7 +88,7 @@ Friend NotInheritable Class SilaInvoiceHeadersProvider
         Return metadata
     End Function
 
-    Public Overrides Function Load(ctx As SilaReportStudioContext, definition As SilaReportDefinition, resolvedPeriod As KeyValuePair(Of Date, Date), token As Threading.CancellationToken, errors As List(Of String)) As SilaReportProviderResult
+    Public Overrides Function Load(ctx As VelratoReportStudioContext, definition As VelratoReportDefinition, resolvedPeriod As KeyValuePair(Of Date, Date), token As Threading.CancellationToken, errors As List(Of String)) As SilaReportProviderResult
         ' Permission is checked before any parameter parsing, so a denied user gets Denied
         ' even with invalid parameters.
         If Not ctx.ReportAllowed(ReportFlag) Then Return SilaReportProviderResult.Failed(SilaReportProviderState.Denied, "لا تملك صلاحية تقارير حركة الفواتير.")
@@ -97,13 +97,13 @@ Friend NotInheritable Class SilaInvoiceHeadersProvider
         ' A definition period overrides date_from and date_to, which are then neither read nor
         ' validated.
         If definition.Period Is Nothing Then
-            fromDate = SilaReportDefinition.StrictDate(definition.Params, "date_from", errors)
-            toDate = SilaReportDefinition.StrictDate(definition.Params, "date_to", errors)
+            fromDate = VelratoReportDefinition.StrictDate(definition.Params, "date_from", errors)
+            toDate = VelratoReportDefinition.StrictDate(definition.Params, "date_to", errors)
         Else
             fromDate = resolvedPeriod.Key
             toDate = resolvedPeriod.Value
         End If
-        Dim branchId = SilaReportDefinition.StrictLong(definition.Params, "branch_id", errors)
+        Dim branchId = VelratoReportDefinition.StrictLong(definition.Params, "branch_id", errors)
         ' The errors list is shared with the caller, so any entry already in it also fails the
         ' load. All messages are joined with " | ".
         If errors.Count > 0 Then Return SilaReportProviderResult.Failed(SilaReportProviderState.Invalid, String.Join(" | ", errors))
@@ -190,7 +190,7 @@ Friend NotInheritable Class SilaInvoiceLinesProvider
         End Get
     End Property
 
-    Public Overrides Function Describe(ctx As SilaReportStudioContext) As SilaReportDatasetMetadata
+    Public Overrides Function Describe(ctx As VelratoReportStudioContext) As SilaReportDatasetMetadata
         Dim metadata As New SilaReportDatasetMetadata With {
             .DatasetId = Id,
             .Title = "سطور الفواتير",
@@ -242,18 +242,18 @@ Friend NotInheritable Class SilaInvoiceLinesProvider
         Return metadata
     End Function
 
-    Public Overrides Function Load(ctx As SilaReportStudioContext, definition As SilaReportDefinition, resolvedPeriod As KeyValuePair(Of Date, Date), token As Threading.CancellationToken, errors As List(Of String)) As SilaReportProviderResult
+    Public Overrides Function Load(ctx As VelratoReportStudioContext, definition As VelratoReportDefinition, resolvedPeriod As KeyValuePair(Of Date, Date), token As Threading.CancellationToken, errors As List(Of String)) As SilaReportProviderResult
         If Not ctx.ReportAllowed(ReportFlag) Then Return SilaReportProviderResult.Failed(SilaReportProviderState.Denied, "لا تملك صلاحية حركة الأصناف.")
         Dim fromDate As Date?
         Dim toDate As Date?
         If definition.Period Is Nothing Then
-            fromDate = SilaReportDefinition.StrictDate(definition.Params, "date_from", errors)
-            toDate = SilaReportDefinition.StrictDate(definition.Params, "date_to", errors)
+            fromDate = VelratoReportDefinition.StrictDate(definition.Params, "date_from", errors)
+            toDate = VelratoReportDefinition.StrictDate(definition.Params, "date_to", errors)
         Else
             fromDate = resolvedPeriod.Key
             toDate = resolvedPeriod.Value
         End If
-        Dim itemId = SilaReportDefinition.StrictLong(definition.Params, "item_id", errors)
+        Dim itemId = VelratoReportDefinition.StrictLong(definition.Params, "item_id", errors)
         If errors.Count > 0 Then Return SilaReportProviderResult.Failed(SilaReportProviderState.Invalid, String.Join(" | ", errors))
 
         Dim sql As New StringBuilder()

@@ -219,7 +219,7 @@ Public NotInheritable Class SilaReportDimensions
             RegisteredRules.Remove(view)
             RegisteredRules.Add(view, rule)
             If Not _layoutHandlerAttached Then
-                AddHandler SilaScreenLayoutService.LayoutRestored, AddressOf OnLayoutRestored
+                AddHandler VelratoScreenLayoutService.LayoutRestored, AddressOf OnLayoutRestored
                 _layoutHandlerAttached = True
             End If
         End SyncLock

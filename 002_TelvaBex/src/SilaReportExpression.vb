@@ -4,7 +4,7 @@ Imports System.Globalization
 ''' Evaluates to its fixed value whatever the row, and never adds a note.
 ''' </summary>
 Public NotInheritable Class SilaReportLiteralExpression
-    Inherits SilaReportExpression
+    Inherits VelratoReportExpression
 
     Public ReadOnly Value As Decimal
 
@@ -18,7 +18,7 @@ Public NotInheritable Class SilaReportLiteralExpression
 End Class
 
 Public NotInheritable Class SilaReportFieldExpression
-    Inherits SilaReportExpression
+    Inherits VelratoReportExpression
 
     Public ReadOnly Field As String
 
@@ -44,13 +44,13 @@ Public NotInheritable Class SilaReportFieldExpression
 End Class
 
 Public NotInheritable Class SilaReportBinaryExpression
-    Inherits SilaReportExpression
+    Inherits VelratoReportExpression
 
     Public ReadOnly Op As String
-    Public ReadOnly Left As SilaReportExpression
-    Public ReadOnly Right As SilaReportExpression
+    Public ReadOnly Left As VelratoReportExpression
+    Public ReadOnly Right As VelratoReportExpression
 
-    Public Sub New(op As String, left As SilaReportExpression, right As SilaReportExpression)
+    Public Sub New(op As String, left As VelratoReportExpression, right As VelratoReportExpression)
         Me.Op = op
         Me.Left = left
         Me.Right = right

@@ -27,7 +27,7 @@ Public NotInheritable Class SilaReportStudio
     End Function
 
     ''' <summary>تحقق من «تعريف» موجود ضد مجموعة بيانات؛ للمعاينة والتنفيذ.</summary>
-    Public Shared Function Validate(definition As SilaReportDefinition,
+    Public Shared Function Validate(definition As VelratoReportDefinition,
                                     metadata As SilaReportDatasetMetadata,
                                     errors As List(Of String)) As Boolean
         If definition Is Nothing OrElse metadata Is Nothing Then
@@ -250,7 +250,7 @@ Public NotInheritable Class SilaReportStudio
     End Function
 
     ''' <summary>يتحقق من أن كل حقل في التعبير معلوم للمستخدم ورقمي.</summary>
-    Private Shared Sub ValidateExpression(expression As SilaReportExpression,
+    Private Shared Sub ValidateExpression(expression As VelratoReportExpression,
                                           owner As String,
                                           known As Dictionary(Of String, SilaReportFieldMetadata),
                                           errors As List(Of String))
@@ -265,7 +265,7 @@ Public NotInheritable Class SilaReportStudio
     End Sub
 
     ''' <summary>يجمع أسماء الحقول في شجرة التعبير.</summary>
-    Public Shared Function CollectFields(expression As SilaReportExpression) As List(Of String)
+    Public Shared Function CollectFields(expression As VelratoReportExpression) As List(Of String)
         Dim result As New List(Of String)
         CollectInto(expression, result)
         Return result
@@ -274,7 +274,7 @@ Public NotInheritable Class SilaReportStudio
     ''' <summary>
     ''' Only field leaves and binary nodes are walked; any other node contributes no fields.
     ''' </summary>
-    Private Shared Sub CollectInto(expression As SilaReportExpression, fields As List(Of String))
+    Private Shared Sub CollectInto(expression As VelratoReportExpression, fields As List(Of String))
         Dim leaf = TryCast(expression, SilaReportFieldExpression)
         If leaf IsNot Nothing Then
             If Not fields.Contains(leaf.Field) Then fields.Add(leaf.Field)
@@ -310,9 +310,9 @@ Public NotInheritable Class SilaReportStudio
     ''' <param name="ctx">
     ''' سياق التنفيذ: المستخدم الفاعل، صلاحيات الجلسة، لقطة البرنامج وفرع العمل.
     ''' </param>
-    Public Shared Function Run(ctx As SilaReportStudioContext,
+    Public Shared Function Run(ctx As VelratoReportStudioContext,
                                json As JObject,
-                               token As Threading.CancellationToken) As SilaReportRunResult
+                               token As Threading.CancellationToken) As VelratoReportRunResult
         ' Narrative text is added only to a successful result that has both a table and a preview.
         Dim result = RunCore(ctx, json, token)
         Try
@@ -344,12 +344,12 @@ Public NotInheritable Class SilaReportStudio
     End Function
 
     ''' <summary>تشغيل القالب الخام قبل إلحاق كتلة السرد الاختيارية.</summary>
-    Private Shared Function RunCore(ctx As SilaReportStudioContext,
+    Private Shared Function RunCore(ctx As VelratoReportStudioContext,
                                     json As JObject,
-                                    token As Threading.CancellationToken) As SilaReportRunResult
+                                    token As Threading.CancellationToken) As VelratoReportRunResult
         ' The definition is parsed before the context check, so a malformed definition is reported
         ' even when the context is no longer valid.
-        Dim parsed = SilaReportDefinition.Parse(json)
+        Dim parsed = VelratoReportDefinition.Parse(json)
         If Not parsed.Ok Then
             Return Failed("INVALID_DEFINITION", String.Join(" | ", parsed.Errors))
         End If
@@ -406,7 +406,7 @@ Public NotInheritable Class SilaReportStudio
         ' The definition is parsed a second time from a deep clone so that its Params and Period
         ' can be rewritten with concrete dates. parsed.Definition keeps its relative Period, which
         ' Materialize validates again and which the provenance block reports.
-        Dim materialized As SilaReportDefinition = SilaReportDefinition.Parse(CType(json.DeepClone(), JObject)).Definition
+        Dim materialized As VelratoReportDefinition = VelratoReportDefinition.Parse(CType(json.DeepClone(), JObject)).Definition
 
         ' User, program snapshot and branch are set only for Describe, validation and loading.
         ' Returning inside this block still disposes the scope.
@@ -451,8 +451,8 @@ Public NotInheritable Class SilaReportStudio
                 End If
                 ' date_from and date_to are checked strictly even when no Period is set. A start
                 ' later than the end is an error.
-                Dim fromDate = SilaReportDefinition.StrictDate(materialized.Params, "date_from", validationErrors)
-                Dim toDate = SilaReportDefinition.StrictDate(materialized.Params, "date_to", validationErrors)
+                Dim fromDate = VelratoReportDefinition.StrictDate(materialized.Params, "date_from", validationErrors)
+                Dim toDate = VelratoReportDefinition.StrictDate(materialized.Params, "date_to", validationErrors)
                 If fromDate.HasValue AndAlso toDate.HasValue AndAlso fromDate.Value > toDate.Value Then
                     validationErrors.Add("بداية الفترة بعد نهايتها.")
                 End If
@@ -519,7 +519,7 @@ Public NotInheritable Class SilaReportStudio
             ' not appear in Run's output.
             report.Json("preview")("provenance") = provenance
 
-            Return New SilaReportRunResult With {.Ok = True,
+            Return New VelratoReportRunResult With {.Ok = True,
                                                  .PreviewJson = report.Json,
                                                  .OutputTable = report.OutputTable,
                                                  .RawTable = providerResult.Table}
@@ -530,8 +530,8 @@ Public NotInheritable Class SilaReportStudio
         End Try
     End Function
 
-    Private Shared Function Failed(code As String, message As String) As SilaReportRunResult
-        Return New SilaReportRunResult With {.Ok = False, .ErrorCode = code, .Message = message}
+    Private Shared Function Failed(code As String, message As String) As VelratoReportRunResult
+        Return New VelratoReportRunResult With {.Ok = False, .ErrorCode = code, .Message = message}
     End Function
 
     ''' <summary>
@@ -539,7 +539,7 @@ Public NotInheritable Class SilaReportStudio
     ''' والترتيب والتقطيع والمجاميع. إذا كان المصدر غير مكتمل رُفض التجميع والرسم والحد
     ''' وتصفية الناتج، وحُجبت المجاميع. تُرجع النتيجة معلّمة بـ complete.
     ''' </summary>
-    Public Shared Function Materialize(definition As SilaReportDefinition,
+    Public Shared Function Materialize(definition As VelratoReportDefinition,
                                        metadata As SilaReportDatasetMetadata,
                                        table As DataTable,
                                        providerComplete As Boolean) As SilaReportMaterialized
@@ -563,7 +563,7 @@ Public NotInheritable Class SilaReportStudio
         Dim columns = definition.Columns.Where(Function(c) c.Visible).ToList()
         ' ToDictionary throws ArgumentException on a duplicate computed key, which Run reports as
         ' INVALID_RESULT.
-        Dim computed As Dictionary(Of String, SilaReportExpression) =
+        Dim computed As Dictionary(Of String, VelratoReportExpression) =
             definition.Columns.Where(Function(c) c.Expression IsNot Nothing).ToDictionary(
                 Function(c) c.Key, Function(c) c.Expression)
 
@@ -767,9 +767,9 @@ Public NotInheritable Class SilaReportStudio
     End Function
 
     ''' <summary>ينشئ جدولًا غير مجمّع: أعمدة العرض مع أعمدة الحساب.</summary>
-    Private Shared Function BuildFlatTable(definition As SilaReportDefinition,
+    Private Shared Function BuildFlatTable(definition As VelratoReportDefinition,
                                            rows As List(Of DataRow),
-                                           computed As Dictionary(Of String, SilaReportExpression),
+                                           computed As Dictionary(Of String, VelratoReportExpression),
                                            notes As List(Of String)) As DataTable
         ' Every definition column is added as Object; a repeated key is added once.
         Dim table As New DataTable("studio_output")
@@ -791,10 +791,10 @@ Public NotInheritable Class SilaReportStudio
     End Function
 
     ''' <summary>ينشئ جدول تقرير مجمّع على المجموعات.</summary>
-    Private Shared Function BuildGroupedTable(definition As SilaReportDefinition,
+    Private Shared Function BuildGroupedTable(definition As VelratoReportDefinition,
                                               metadata As SilaReportDatasetMetadata,
                                               rows As List(Of DataRow),
-                                              computed As Dictionary(Of String, SilaReportExpression),
+                                              computed As Dictionary(Of String, VelratoReportExpression),
                                               notes As List(Of String),
                                               Optional ByRef groupRows As List(Of List(Of DataRow)) = Nothing) As DataTable
         ' Dictionary enumeration order is not guaranteed, so a separate list keeps groups in
@@ -848,7 +848,7 @@ Public NotInheritable Class SilaReportStudio
     End Function
 
     ''' <summary>يرتب بواسطة الترتيب المقرر، ترتيبًا آمنًا للنوعية.</summary>
-    Private Shared Sub ApplySort(definition As SilaReportDefinition, rows As List(Of DataRow))
+    Private Shared Sub ApplySort(definition As VelratoReportDefinition, rows As List(Of DataRow))
         If definition.Sort.Count = 0 Then Return
         Dim comparer As SilaReportValueComparer = SilaReportValueComparer.Instance
         ' List.Sort is not stable, so rows that compare equal on every sort key may change order.
@@ -870,7 +870,7 @@ Public NotInheritable Class SilaReportStudio
     ''' <summary>يحسب مقياسًا.</summary>
     Public Shared Function ComputeAggregate(metric As SilaReportMetric,
                                             rows As IEnumerable(Of DataRow),
-                                            computed As Dictionary(Of String, SilaReportExpression),
+                                            computed As Dictionary(Of String, VelratoReportExpression),
                                             notes As List(Of String)) As Decimal?
         Dim materialized As List(Of DataRow) = rows.ToList()
         Select Case metric.Aggregate
@@ -937,8 +937,8 @@ Public NotInheritable Class SilaReportStudio
 
     ''' <summary>هل يملك الصف قيمة صالحة للمقياس المجمّع (فراغ = غياب الأصل).</summary>
     Private Shared Function HasValue(row As DataRow, key As String,
-                                     computed As Dictionary(Of String, SilaReportExpression)) As Boolean
-        Dim expression As SilaReportExpression = Nothing
+                                     computed As Dictionary(Of String, VelratoReportExpression)) As Boolean
+        Dim expression As VelratoReportExpression = Nothing
         If computed.TryGetValue(key, expression) Then
             ' A throwaway notes list is used, so counting never adds notes.
             Return expression.Evaluate(row, New List(Of String)).HasValue
@@ -982,9 +982,9 @@ Public NotInheritable Class SilaReportStudio
 
     ''' <summary>عددي لحقل من صف، محسوبًا إن كان تعبيرًا.</summary>
     Private Shared Function NumericOf(row As DataRow, key As String,
-                                      computed As Dictionary(Of String, SilaReportExpression),
+                                      computed As Dictionary(Of String, VelratoReportExpression),
                                       notes As List(Of String)) As Decimal?
-        Dim expression As SilaReportExpression = Nothing
+        Dim expression As VelratoReportExpression = Nothing
         If computed IsNot Nothing AndAlso computed.TryGetValue(key, expression) Then
             Return expression.Evaluate(row, notes)
         End If
@@ -993,9 +993,9 @@ Public NotInheritable Class SilaReportStudio
 
     ''' <summary>قيمة خلية: حسابية أو خام.</summary>
     Private Shared Function CellValue(row As DataRow, key As String,
-                                      computed As Dictionary(Of String, SilaReportExpression),
+                                      computed As Dictionary(Of String, VelratoReportExpression),
                                       notes As List(Of String)) As Object
-        Dim expression As SilaReportExpression = Nothing
+        Dim expression As VelratoReportExpression = Nothing
         If computed.TryGetValue(key, expression) Then
             Dim value = expression.Evaluate(row, notes)
             Return If(value.HasValue, CObj(value.Value), DBNull.Value)
@@ -1024,7 +1024,7 @@ Public NotInheritable Class SilaReportStudio
     End Function
 
     ''' <summary>خريطة أنواع مفتاح → نوع: الحقول المصرح بها، والأعمدة الحسابية رقمية.</summary>
-    Private Shared Function BuildTypeMap(definition As SilaReportDefinition,
+    Private Shared Function BuildTypeMap(definition As VelratoReportDefinition,
                                          metadata As SilaReportDatasetMetadata) As Dictionary(Of String, String)
         ' The first declared type wins. Expression columns become number; a bucket makes the
         ' column text, even over an expression.

@@ -44,7 +44,7 @@ End Class
 
 Public NotInheritable Class SilaReportStudioAccess
     Friend Shared WorkspaceShellProbe As Func(Of Boolean)
-    Friend Shared TestInputsOverride As Func(Of SilaReportStudioContext, SilaReportStudioAccessInputs, SilaReportStudioAccessInputs)
+    Friend Shared TestInputsOverride As Func(Of VelratoReportStudioContext, SilaReportStudioAccessInputs, SilaReportStudioAccessInputs)
 
     Private Sub New()
     End Sub
@@ -142,7 +142,7 @@ Public NotInheritable Class SilaReportStudioAccess
         End Try
     End Function
 
-    Friend Shared Function Capture(context As SilaReportStudioContext, includeQuota As Boolean) As SilaReportStudioAccessInputs
+    Friend Shared Function Capture(context As VelratoReportStudioContext, includeQuota As Boolean) As SilaReportStudioAccessInputs
         Dim inputs As New SilaReportStudioAccessInputs With {
             .SessionValid = context IsNot Nothing AndAlso context.CaptureValid AndAlso context.StillValid(),
             .IsSilaProduct = IsSilaProduct(),
@@ -171,7 +171,7 @@ Public NotInheritable Class SilaReportStudioAccess
         If includeQuota AndAlso Not licensedReady AndAlso inputs.AiPermission AndAlso inputs.AiLicence AndAlso context IsNot Nothing Then
             Try
                 Using SilaReportStudioService.EnterActor(context)
-                    Dim decision As SilaAiQuotaDecision = SilaAiQuotaService.EvaluateExecution("", New SilaAiLogContext With {.Source = "report-studio"}, "")
+                    Dim decision As VelratoAiQuotaDecision = SilaAiQuotaService.EvaluateExecution("", New SilaAiLogContext With {.Source = "report-studio"}, "")
                     If decision IsNot Nothing Then
                         inputs.QuotaKnown = True
                         inputs.QuotaAvailable = decision.CanExecute AndAlso Not decision.IsBlocked AndAlso Not decision.IsAiDisabled
@@ -196,7 +196,7 @@ Public NotInheritable Class SilaReportStudioAccess
         Return inputs
     End Function
 
-    Friend Shared Function Evaluate(context As SilaReportStudioContext,
+    Friend Shared Function Evaluate(context As VelratoReportStudioContext,
                                     Optional includeQuota As Boolean = False) As SilaReportStudioCapabilities
         Return Decide(Capture(context, includeQuota))
     End Function

@@ -19,7 +19,7 @@ Friend NotInheritable Class SilaReportStudioAnalysis
     ''' Returns False instead of throwing when the access check fails, so callers can use it as a
     ''' plain gate.
     ''' </summary>
-    Friend Shared Function Available(context As SilaReportStudioContext) As Boolean
+    Friend Shared Function Available(context As VelratoReportStudioContext) As Boolean
         If context Is Nothing OrElse Not context.CaptureValid Then Return False
         Try
             Return SilaReportStudioAccess.Evaluate(context, False).CanGenerateAi
@@ -28,8 +28,8 @@ Friend NotInheritable Class SilaReportStudioAnalysis
         End Try
     End Function
 
-    Friend Shared Sub Validate(context As SilaReportStudioContext,
-                               definition As SilaReportDefinition)
+    Friend Shared Sub Validate(context As VelratoReportStudioContext,
+                               definition As VelratoReportDefinition)
         If Not Available(context) Then Throw New UnauthorizedAccessException(DenialText)
         Dim verdict As SilaReportStudioSqlGuard.Verdict
         ' The guard and its catalogue are evaluated inside the caller's actor scope. The scope is
@@ -61,9 +61,9 @@ Friend NotInheritable Class SilaReportStudioAnalysis
     ''' Denial and bad input come back as failed results, not exceptions. Only cancellation
     ''' propagates.
     ''' </summary>
-    Friend Shared Function Run(ctx As SilaReportStudioContext,
-                               definition As SilaReportDefinition,
-                               token As System.Threading.CancellationToken) As SilaReportRunResult
+    Friend Shared Function Run(ctx As VelratoReportStudioContext,
+                               definition As VelratoReportDefinition,
+                               token As System.Threading.CancellationToken) As VelratoReportRunResult
         If Not Available(ctx) Then Return Failed("DENIED", DenialText)
         token.ThrowIfCancellationRequested()
         If definition Is Nothing OrElse
@@ -94,8 +94,8 @@ Friend NotInheritable Class SilaReportStudioAnalysis
         Else
             ' StrictDate records problems in the list instead of throwing, so every bad date is
             ' reported in one message.
-            dateFrom = SilaReportDefinition.StrictDate(definition.Params, "date_from", problems)
-            dateTo = SilaReportDefinition.StrictDate(definition.Params, "date_to", problems)
+            dateFrom = VelratoReportDefinition.StrictDate(definition.Params, "date_from", problems)
+            dateTo = VelratoReportDefinition.StrictDate(definition.Params, "date_to", problems)
         End If
         If problems.Count > 0 Then Return Failed("INVALID_DEFINITION", String.Join(" | ", problems))
         ' Either bound may be open, and equal dates (a single day) are accepted. Only a reversed
@@ -163,7 +163,7 @@ Friend NotInheritable Class SilaReportStudioAnalysis
                                  CType(dateTo.Value.ToString("yyyy-MM-dd",
                                            Globalization.CultureInfo.InvariantCulture), JToken))),
                 New JProperty("row_cap", 50000))
-            Return New SilaReportRunResult With {
+            Return New VelratoReportRunResult With {
                 .Ok = True, .PreviewJson = materialized.Json,
                 .OutputTable = materialized.OutputTable, .RawTable = outcome.Table}
         Catch ex As ArgumentException
@@ -228,8 +228,8 @@ Friend NotInheritable Class SilaReportStudioAnalysis
         Return metadata
     End Function
 
-    Private Shared Function Failed(code As String, message As String) As SilaReportRunResult
-        Return New SilaReportRunResult With {.Ok = False, .ErrorCode = code, .Message = message}
+    Private Shared Function Failed(code As String, message As String) As VelratoReportRunResult
+        Return New VelratoReportRunResult With {.Ok = False, .ErrorCode = code, .Message = message}
     End Function
 
 End Class

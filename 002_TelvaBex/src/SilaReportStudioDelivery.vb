@@ -19,7 +19,7 @@ Friend NotInheritable Class SilaReportStudioDelivery
         End Using
     End Sub
 
-    Friend Shared Sub Capture(context As SilaReportStudioContext, rendered As SilaReportStudioRendered)
+    Friend Shared Sub Capture(context As VelratoReportStudioContext, rendered As VelratoReportStudioRendered)
         SilaReportStudioService.Demand(context)
         EnsureSchema(context.Source)
         Dim web = context.OriginalWebAuthority
@@ -42,7 +42,7 @@ Friend NotInheritable Class SilaReportStudioDelivery
         End Using
     End Sub
 
-    Friend Shared Function Send(context As SilaReportStudioContext, payload As JObject) As JObject
+    Friend Shared Function Send(context As VelratoReportStudioContext, payload As JObject) As JObject
         SilaReportStudioService.Demand(context)
         If Not GlobalVariables.FormAccess("الواتساب", False) OrElse Not context.ReportAllowed("BarWhatsApp") Then Throw New UnauthorizedAccessException("لا تملك صلاحية أو ترخيص واتساب.")
         Dim runId As Guid, accountId As Long

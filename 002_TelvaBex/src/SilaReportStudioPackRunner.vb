@@ -30,7 +30,7 @@ Friend NotInheritable Class SilaReportStudioPackRunner
     ''' ErrorCode; only cancellation is thrown. Every outcome, early returns included, is logged in
     ''' the Finally block.
     ''' </summary>
-    Friend Shared Function Execute(ByVal ctx As SilaReportStudioContext, ByVal sql As String, ByVal fromDate As Date?, ByVal toDate As Date?,
+    Friend Shared Function Execute(ByVal ctx As VelratoReportStudioContext, ByVal sql As String, ByVal fromDate As Date?, ByVal toDate As Date?,
                             ByVal timeoutSeconds As Integer, ByVal token As CancellationToken) As SilaReportStudioPackRun
         Dim run As New SilaReportStudioPackRun With {.FromDate = fromDate, .ToDate = toDate}
         Dim timer As Stopwatch = Stopwatch.StartNew()
@@ -270,7 +270,7 @@ Friend NotInheritable Class SilaReportStudioPackRunner
         Return New Date(today.Year - 1, yearStart.Month, day)
     End Function
 
-    Private Shared Sub Log(ByVal ctx As SilaReportStudioContext, ByVal sql As String, ByVal run As SilaReportStudioPackRun)
+    Private Shared Sub Log(ByVal ctx As VelratoReportStudioContext, ByVal sql As String, ByVal run As SilaReportStudioPackRun)
         Try
             ' A missing context is logged as user -1, and the query text is cut to 4000
             ' characters.

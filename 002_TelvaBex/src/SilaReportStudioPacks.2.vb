@@ -52,7 +52,7 @@ Friend NotInheritable Class SilaReportStudioPacks
     End Function
 
     ''' <summary>الحزم بصيغة الحارس: الأعمدة المسموح بها لجلسة المستخدم فقط؛ مجال المستخدم تقليص لا توسيع.</summary>
-    Friend Shared Function GuardCatalogue(ByVal ctx As SilaReportStudioContext) As List(Of SilaReportStudioSqlGuard.Pack)
+    Friend Shared Function GuardCatalogue(ByVal ctx As VelratoReportStudioContext) As List(Of SilaReportStudioSqlGuard.Pack)
         ' Denied packs are left out entirely. Allowed packs carry only Columns(ctx), the user's
         ' subset, never AllColumns. The guard can only narrow what the dictionary describes.
         Dim packs As New List(Of SilaReportStudioSqlGuard.Pack)
@@ -122,7 +122,7 @@ Friend NotInheritable Class SilaReportStudioPacks
     End Function
 
     ''' <summary>ملاحظات كل جلسة بقدرها: الحزم المحجوبة والأعمدة المحذوفة، حتى لا يذكرها الذكاء كما لو كانت متاحة له ويحول عليه المستخدم حين لا يجده.</summary>
-    Friend Shared Function UserNotes(ByVal ctx As SilaReportStudioContext) As String
+    Friend Shared Function UserNotes(ByVal ctx As VelratoReportStudioContext) As String
         Dim builder As New System.Text.StringBuilder()
 
         ' Denied packs are named once as a whole. Their columns are not listed again in the
@@ -514,7 +514,7 @@ Friend NotInheritable Class SilaReportStudioPacks
     ''' Returns the ID the user is fixed to, or 0 when the user may change it. A return of 0 means
     ''' "no filter", never "ID 0".
     ''' </summary>
-    Private Shared Function LockedValue(ByVal ctx As SilaReportStudioContext, ByVal valueColumn As String, ByVal changeColumn As String) As Long
+    Private Shared Function LockedValue(ByVal ctx As VelratoReportStudioContext, ByVal valueColumn As String, ByVal changeColumn As String) As Long
         Dim row = ctx.UserRow
         If row Is Nothing Then
             ' Without a user row, only an Actor of 0 continues, and then no lock applies. Any
@@ -538,7 +538,7 @@ Friend NotInheritable Class SilaReportStudioPacks
     ''' Returns False when there is no row, no such column, or a NULL value. Only a nonzero value
     ''' returns True.
     ''' </summary>
-    Private Shared Function UserFlag(ByVal ctx As SilaReportStudioContext, ByVal key As String) As Boolean
+    Private Shared Function UserFlag(ByVal ctx As VelratoReportStudioContext, ByVal key As String) As Boolean
         Return ctx.UserRow IsNot Nothing AndAlso ctx.UserRow.Table.Columns.Contains(key) AndAlso Not ctx.UserRow.IsNull(key) AndAlso Convert.ToDecimal(ctx.UserRow(key), Globalization.CultureInfo.InvariantCulture) <> 0D
     End Function
 

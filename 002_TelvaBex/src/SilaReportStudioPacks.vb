@@ -46,18 +46,18 @@ Friend NotInheritable Class SilaReportStudioPack
     ''' <summary>Every column of the pack; what a user sees is chosen by Columns.</summary>
     Public Property AllColumns As New List(Of SilaReportStudioPackColumn)
     ''' <summary>Builds the part of the query after the column list, adding its parameters under the given prefix.</summary>
-    Public Property BuildTail As Func(Of SilaReportStudioContext, Date?, Date?, String, List(Of SqlParameter), String)
+    Public Property BuildTail As Func(Of VelratoReportStudioContext, Date?, Date?, String, List(Of SqlParameter), String)
     Public Property GroupBy As String = ""
 
     ''' <summary>May this user enter the pack at all? True when one of its flags is inside his scope.</summary>
-    Friend Function Allowed(ByVal ctx As SilaReportStudioContext) As Boolean
+    Friend Function Allowed(ByVal ctx As VelratoReportStudioContext) As Boolean
         ' A missing context, or a pack with no flags, is never allowed.
         Return ctx IsNot Nothing AndAlso ReportFlags.Any(Function(flag) ctx.ReportAllowed(flag))
     End Function
 
     ''' <summary>The columns that may be shown to this user: amount columns only when he may view
     ''' amounts, and each column only where all of its probed sources exist for him.</summary>
-    Friend Function Columns(ByVal ctx As SilaReportStudioContext) As List(Of SilaReportStudioPackColumn)
+    Friend Function Columns(ByVal ctx As VelratoReportStudioContext) As List(Of SilaReportStudioPackColumn)
         ' Whether amounts may be viewed does not depend on the context passed in.
         Dim amounts As Boolean = SilaInventoryReportQueryPolicy.CanViewAmounts()
         ' A column with no probes is always kept. Each probe passes its first two entries to
@@ -68,7 +68,7 @@ Friend NotInheritable Class SilaReportStudioPack
 
     ''' <summary>Produces the pack's own query; its parameters carry a per-pack prefix
     ''' so that packs do not collide when they are joined as CTEs.</summary>
-    Friend Function Build(ByVal ctx As SilaReportStudioContext, ByVal fromDate As Date?, ByVal toDate As Date?) As SilaReportStudioPackSql
+    Friend Function Build(ByVal ctx As VelratoReportStudioContext, ByVal fromDate As Date?, ByVal toDate As Date?) As SilaReportStudioPackSql
         Dim result As New SilaReportStudioPackSql()
         Dim query As New StringBuilder("SELECT ")
         ' Columns keep the order of AllColumns, and each is selected under its Name.

@@ -58,8 +58,8 @@ Friend NotInheritable Class SilaReportStudioReconcile
     ' At most two sentences comparing the plain sums of an analysis result with
     ' an official run over the same period. Only pack measures declared in
     ' References are compared.
-    Friend Shared Function Line(context As SilaReportStudioContext,
-                                run As SilaReportRunResult,
+    Friend Shared Function Line(context As VelratoReportStudioContext,
+                                run As VelratoReportRunResult,
                                 token As System.Threading.CancellationToken) As String
         Try
             If context Is Nothing OrElse run Is Nothing OrElse Not run.Ok OrElse
@@ -140,7 +140,7 @@ Friend NotInheritable Class SilaReportStudioReconcile
     ''' Runs a semantic report on the reference dataset over the same period. Returns Nothing if
     ''' that run fails, lacks the column, or is incomplete.
     ''' </summary>
-    Private Shared Function Official(context As SilaReportStudioContext,
+    Private Shared Function Official(context As VelratoReportStudioContext,
                                      entry As Reference,
                                      fromText As String,
                                      toText As String,

@@ -9,14 +9,14 @@ Friend NotInheritable Class SilaReportStudioRepository
     Private Sub New()
     End Sub
 
-    Friend Shared Function IsAdministrator(context As SilaReportStudioContext) As Boolean
+    Friend Shared Function IsAdministrator(context As VelratoReportStudioContext) As Boolean
         ' A null context is never an administrator. Actor 0 always is, without a permission
         ' lookup.
         Return context IsNot Nothing AndAlso ((context.Actor = 0L) OrElse
                                               SilaPermissionEvaluator.EvaluateFor(context.Subject, "settings.security.access", False).ExecuteAllowed)
     End Function
 
-    Friend Shared Function Execute(context As SilaReportStudioContext, action As String, payload As JObject, Optional requestID As Guid = Nothing) As JObject
+    Friend Shared Function Execute(context As VelratoReportStudioContext, action As String, payload As JObject, Optional requestID As Guid = Nothing) As JObject
         Call SilaReportStudioService.Demand(context)
         If Not context.IsWeb Then
             Call SilaReportStudioSchema.EnsureNative(context.Source, context.Actor, context.Generation, context.SourceBinding)

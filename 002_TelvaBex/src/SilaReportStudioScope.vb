@@ -3,7 +3,7 @@ Friend NotInheritable Class SilaReportStudioScope
     Private Sub New()
     End Sub
 
-    Friend Shared Function BranchFilter(context As SilaReportStudioContext, column As String, selected As Long) As String
+    Friend Shared Function BranchFilter(context As VelratoReportStudioContext, column As String, selected As Long) As String
         ' The column name goes straight into the returned SQL text, so only a qualified
         ' "alias.column" identifier is accepted. A negative branch id is also rejected.
         If Not System.Text.RegularExpressions.Regex.IsMatch(column, "^[A-Za-z_][A-Za-z0-9_]*\.[A-Za-z_][A-Za-z0-9_]*$") OrElse selected < 0L Then
@@ -64,7 +64,7 @@ Friend NotInheritable Class SilaReportAccountBalancesProvider
         End Get
     End Property
 
-    Public Overrides Function Describe(context As SilaReportStudioContext) As SilaReportDatasetMetadata
+    Public Overrides Function Describe(context As VelratoReportStudioContext) As SilaReportDatasetMetadata
         Dim meta As New SilaReportDatasetMetadata With {.DatasetId = Id, .Title = "رصيد حساب موثّق",
             .Grain = "حساب واحد وعملة واحدة وفترة وفروع مصرح بها",
             .Description = "رصيد افتتاحي وصافي الفترة ورصيد ختامي من خدمة رصيد سيلا الأصلية؛ يرفض الرصيد الناقص أو الافتتاح غير الممثل في القيود."}
@@ -86,20 +86,20 @@ Friend NotInheritable Class SilaReportAccountBalancesProvider
         Return meta
     End Function
 
-    Public Overrides Function Load(context As SilaReportStudioContext, definition As SilaReportDefinition,
+    Public Overrides Function Load(context As VelratoReportStudioContext, definition As VelratoReportDefinition,
         period As KeyValuePair(Of Date, Date), token As Threading.CancellationToken,
         errors As List(Of String)) As SilaReportProviderResult
         ' Both the report flag and amount visibility are required before any parameter is read.
         If Not context.ReportAllowed(ReportFlag) OrElse Not SilaInventoryReportQueryPolicy.CanViewAmounts() Then
             Return SilaReportProviderResult.Failed(SilaReportProviderState.Denied, "لا تملك صلاحية كشف الحساب ومبالغه.")
         End If
-        Dim accountId = SilaReportDefinition.StrictLong(definition.Params, "account_id", errors)
-        Dim requestedCurrency = SilaReportDefinition.StrictLong(definition.Params, "currency_id", errors)
-        Dim branchId = SilaReportDefinition.StrictLong(definition.Params, "branch_id", errors)
-        Dim costId = SilaReportDefinition.StrictLong(definition.Params, "tree_cost_id", errors)
-        Dim projectId = SilaReportDefinition.StrictLong(definition.Params, "project_id", errors)
-        Dim fromDate = SilaReportDefinition.StrictDate(definition.Params, "date_from", errors)
-        Dim toDate = SilaReportDefinition.StrictDate(definition.Params, "date_to", errors)
+        Dim accountId = VelratoReportDefinition.StrictLong(definition.Params, "account_id", errors)
+        Dim requestedCurrency = VelratoReportDefinition.StrictLong(definition.Params, "currency_id", errors)
+        Dim branchId = VelratoReportDefinition.StrictLong(definition.Params, "branch_id", errors)
+        Dim costId = VelratoReportDefinition.StrictLong(definition.Params, "tree_cost_id", errors)
+        Dim projectId = VelratoReportDefinition.StrictLong(definition.Params, "project_id", errors)
+        Dim fromDate = VelratoReportDefinition.StrictDate(definition.Params, "date_from", errors)
+        Dim toDate = VelratoReportDefinition.StrictDate(definition.Params, "date_to", errors)
         If accountId Is Nothing OrElse accountId.Value <= 0L Then
             errors.Add("حدد معرف حساب صحيحًا؛ لا يجري تخمين الحساب.")
         End If
@@ -222,7 +222,7 @@ Friend NotInheritable Class SilaReportStudioDimensionValidation
     Private Sub New()
     End Sub
 
-    Friend Shared Function ResolveCost(context As SilaReportStudioContext, requested As Long?) As Long?
+    Friend Shared Function ResolveCost(context As VelratoReportStudioContext, requested As Long?) As Long?
         SilaReportStudioService.DemandCurrentAuthority(context)
         Dim effectiveId As Long
         Using connection As New SqlConnection(context.Source)
@@ -259,7 +259,7 @@ Friend NotInheritable Class SilaReportStudioDimensionValidation
         Return requested
     End Function
 
-    Friend Shared Sub Demand(context As SilaReportStudioContext, cost As Long?, project As Long?)
+    Friend Shared Sub Demand(context As VelratoReportStudioContext, cost As Long?, project As Long?)
         ' Authority is demanded both before and after the lookups, so a change while validating
         ' still fails.
         SilaReportStudioService.DemandCurrentAuthority(context)

@@ -24,7 +24,7 @@ Friend NotInheritable Class SilaReportStudioService
     ''' within it. ProgramSnapshot must hold at least one row. UserRow may be Nothing, which
     ''' leaves UserDt Nothing as well.
     ''' </summary>
-    Friend Shared Function EnterActor(ByVal context As SilaReportStudioContext) As IDisposable
+    Friend Shared Function EnterActor(ByVal context As VelratoReportStudioContext) As IDisposable
         Dim scope = SilaExecutionUserContext.BeginIsolatedScope()
         Dim current = SilaExecutionUserContext.Current
         current.User = context.Actor.ToString(Globalization.CultureInfo.InvariantCulture)
@@ -36,12 +36,12 @@ Friend NotInheritable Class SilaReportStudioService
         Return scope
     End Function
 
-    Friend Shared Sub Demand(ByVal context As SilaReportStudioContext)
+    Friend Shared Sub Demand(ByVal context As VelratoReportStudioContext)
         DemandCurrentAuthority(context)
         If Not SilaReportStudioAccess.IsSilaProduct() Then Throw New UnauthorizedAccessException("استوديو التقارير متاح في نظام سيلا.")
     End Sub
 
-    Friend Shared Function DemandAi(ByVal context As SilaReportStudioContext) As SilaReportStudioCapabilities
+    Friend Shared Function DemandAi(ByVal context As VelratoReportStudioContext) As SilaReportStudioCapabilities
         Demand(context)
         Dim capabilities = SilaReportStudioAccess.Evaluate(context, True)
         If Not capabilities.CanGenerateAi Then
@@ -59,7 +59,7 @@ Friend NotInheritable Class SilaReportStudioService
     ''' credential. "licensed" requires both AI permission and licence. Any other mode is
     ''' rejected.
     ''' </summary>
-    Friend Shared Sub ReconfirmAi(ByVal context As SilaReportStudioContext, ByVal mode As String)
+    Friend Shared Sub ReconfirmAi(ByVal context As VelratoReportStudioContext, ByVal mode As String)
         Demand(context)
         Dim inputs = SilaReportStudioAccess.Capture(context, False)
         If mode = "admin" Then
@@ -78,7 +78,7 @@ Friend NotInheritable Class SilaReportStudioService
     ''' Checks the BarSilaAi report flag and the licence directly rather than through capability
     ''' evaluation.
     ''' </summary>
-    Friend Shared Sub DemandAiLicensed(ByVal context As SilaReportStudioContext)
+    Friend Shared Sub DemandAiLicensed(ByVal context As VelratoReportStudioContext)
         DemandCurrentAuthority(context)
         If Not SilaReportStudioAccess.IsSilaProduct() Then Throw New UnauthorizedAccessException("استوديو التقارير متاح في نظام سيلا.")
         If Not context.ReportAllowed("BarSilaAi") OrElse Not SilaModuleAccessService.HasSilaAiLicence() Then
@@ -86,7 +86,7 @@ Friend NotInheritable Class SilaReportStudioService
         End If
     End Sub
 
-    Friend Shared Sub DemandCurrentAuthority(ByVal context As SilaReportStudioContext)
+    Friend Shared Sub DemandCurrentAuthority(ByVal context As VelratoReportStudioContext)
         ' This check runs before any connection is opened.
         If context Is Nothing OrElse Not context.StillValidBeforeLockedDemand() Then
             Throw New UnauthorizedAccessException("تغيرت الجلسة أو الشركة أو الصلاحيات؛ أعد فتح التقرير.")
@@ -135,7 +135,7 @@ Friend NotInheritable Class SilaReportStudioService
     ''' Only datasets that have a registry entry and whose report flag the user holds are
     ''' listed.
     ''' </summary>
-    Friend Shared Function Catalog(ByVal context As SilaReportStudioContext) As JObject
+    Friend Shared Function Catalog(ByVal context As VelratoReportStudioContext) As JObject
         Demand(context)
         Dim datasets As New JArray()
         Using EnterActor(context)
@@ -168,7 +168,7 @@ Friend NotInheritable Class SilaReportStudioService
         Dim freeQuery = SilaReportStudioFreeQuery.Available(context)
         Dim templates As JArray
         Try
-            templates = SilaReportStudioTemplates.Catalog(context)
+            templates = VelratoReportStudioTemplates.Catalog(context)
         Catch ex As UnauthorizedAccessException
             Throw
         Catch ex As Exception
@@ -191,7 +191,7 @@ Friend NotInheritable Class SilaReportStudioService
         ' year requests on the web.
         If Not context.IsWeb Then
             Dim archiveYears As New JArray()
-            For Each yearItem In SilaReportStudioArchives.List(context)
+            For Each yearItem In VelratoReportStudioArchives.List(context)
                 archiveYears.Add(New JObject(
                     New JProperty("fiscal_year", yearItem.FiscalYear),
                     New JProperty("from", yearItem.PeriodFrom.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)),
@@ -220,9 +220,9 @@ Friend NotInheritable Class SilaReportStudioService
         Return result
     End Function
 
-    Friend Shared Function Validate(ByVal context As SilaReportStudioContext, ByVal definition As JObject) As SilaReportDefinition
+    Friend Shared Function Validate(ByVal context As VelratoReportStudioContext, ByVal definition As JObject) As VelratoReportDefinition
         Demand(context)
-        Dim parsed = SilaReportDefinition.Parse(definition)
+        Dim parsed = VelratoReportDefinition.Parse(definition)
         If Not parsed.Ok Then Throw New ArgumentException(String.Join(" | ", parsed.Errors))
         For Each column In parsed.Definition.Columns
             ' مفتاح كل عمود يُتحقق منه هنا بنمط اسم آمن.
@@ -267,7 +267,7 @@ Friend NotInheritable Class SilaReportStudioService
         Return parsed.Definition
     End Function
 
-    Friend Shared Function GenerateAsync(ByVal context As SilaReportStudioContext,
+    Friend Shared Function GenerateAsync(ByVal context As VelratoReportStudioContext,
                                          ByVal prompt As String,
                                          ByVal current As JObject,
                                          ByVal token As Threading.CancellationToken,
@@ -501,7 +501,7 @@ Friend NotInheritable Class SilaReportStudioService
             New JProperty("fallbacks", "default"))
     End Function
 
-    Friend Shared Async Function GenerateCoreAsync(ByVal context As SilaReportStudioContext,
+    Friend Shared Async Function GenerateCoreAsync(ByVal context As VelratoReportStudioContext,
                                                    ByVal prompt As String,
                                                    ByVal current As JObject,
                                                    ByVal token As Threading.CancellationToken,

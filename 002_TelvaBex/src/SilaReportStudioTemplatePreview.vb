@@ -10,13 +10,13 @@ Friend NotInheritable Class SilaReportStudioTemplatePreview
     Private Sub New()
     End Sub
 
-    Friend Shared Function Render(context As SilaReportStudioContext, target As SilaReportStudioTemplates.Target, xml As Byte(), Optional capture As Action(Of XtraReport) = Nothing) As Byte()
+    Friend Shared Function Render(context As VelratoReportStudioContext, target As VelratoReportStudioTemplates.Target, xml As Byte(), Optional capture As Action(Of XtraReport) = Nothing) As Byte()
         ' The same Demand runs again after rendering, so bytes are returned only if it still
         ' passes once the render is done.
         SilaReportStudioService.Demand(context)
         ' These return values are unused. The calls run only for their checks on the target and
         ' the XML, before any database work.
-        SilaReportStudioTemplates.Resolve(context, target.ReportName, target.Sheet)
+        VelratoReportStudioTemplates.Resolve(context, target.ReportName, target.Sheet)
         SilaReportStudioTemplateXml.Read(xml)
         Dim documentID As Long = LatestDocument(context, target)
         ' Zero means no saved, visible, non-waiting document exists. In that case LatestDocument
@@ -35,7 +35,7 @@ Friend NotInheritable Class SilaReportStudioTemplatePreview
                                                  ' edited XML second. The capture callback therefore
                                                  ' sees the final report.
                                                  SilaWebPrints.ApplyStudioCapturedHeader(report, context.Source, target.Sheet, target.Family)
-                                                 SilaReportStudioTemplates.ApplyForPreview(report, xml)
+                                                 VelratoReportStudioTemplates.ApplyForPreview(report, xml)
                                                  If capture IsNot Nothing Then
                                                      capture(report)
                                                  End If
@@ -52,7 +52,7 @@ Friend NotInheritable Class SilaReportStudioTemplatePreview
         Return rendered
     End Function
 
-    Friend Shared Function LatestDocument(context As SilaReportStudioContext, target As SilaReportStudioTemplates.Target) As Long
+    Friend Shared Function LatestDocument(context As VelratoReportStudioContext, target As VelratoReportStudioTemplates.Target) As Long
         ' A non-pooled connection is used, so the session context keys set below stay with this
         ' one query.
         Dim builder As New SqlConnectionStringBuilder(context.Source) With {.Pooling = False}

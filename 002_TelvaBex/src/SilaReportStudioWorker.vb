@@ -16,7 +16,7 @@ Friend NotInheritable Class SilaReportStudioWorker
     ''' 32 hex digits. The origin falls back from dataset_id to report_key to kind, so a source
     ''' without either gives something like "saved:saved".
     ''' </summary>
-    Private Shared Function StoreArtifacts(authority As SilaAiArtifactAuthority.Snapshot, definition As JObject, output As SilaReportStudioRendered) As JArray
+    Private Shared Function StoreArtifacts(authority As SilaAiArtifactAuthority.Snapshot, definition As JObject, output As VelratoReportStudioRendered) As JArray
         Dim source = CType(definition("source"), JObject)
         Dim origin = CStr(source("kind")) & ":" & If(CStr(source("dataset_id")), If(CStr(source("report_key")), CStr(source("kind"))))
         Dim fileName = "SilaReport-" & output.RunID.ToString("N")
@@ -26,7 +26,7 @@ Friend NotInheritable Class SilaReportStudioWorker
                           New JObject(New JProperty("print_job_id", xlsxJob.ToString("D")), New JProperty("file_name", fileName & ".xlsx"), New JProperty("format", "xlsx"), New JProperty("caption", "تقرير سيلا Excel")))
     End Function
 
-    Private Shared Function TemplatePreviewAsync(context As SilaReportStudioContext, target As SilaReportStudioTemplates.Target, xml As Byte(), token As Threading.CancellationToken) As Task(Of Byte())
+    Private Shared Function TemplatePreviewAsync(context As VelratoReportStudioContext, target As VelratoReportStudioTemplates.Target, xml As Byte(), token As Threading.CancellationToken) As Task(Of Byte())
         ' Without RunContinuationsAsynchronously, the awaiting code could resume on the
         ' short-lived STA thread.
         Dim source As New TaskCompletionSource(Of Byte())(TaskCreationOptions.RunContinuationsAsynchronously)
@@ -50,8 +50,8 @@ Friend NotInheritable Class SilaReportStudioWorker
         Return source.Task
     End Function
 
-    Private Shared Function RenderAsync(context As SilaReportStudioContext, definition As JObject, run As SilaReportRunResult, token As Threading.CancellationToken) As Task(Of SilaReportStudioRendered)
-        Dim source As New TaskCompletionSource(Of SilaReportStudioRendered)(TaskCreationOptions.RunContinuationsAsynchronously)
+    Private Shared Function RenderAsync(context As VelratoReportStudioContext, definition As JObject, run As VelratoReportRunResult, token As Threading.CancellationToken) As Task(Of VelratoReportStudioRendered)
+        Dim source As New TaskCompletionSource(Of VelratoReportStudioRendered)(TaskCreationOptions.RunContinuationsAsynchronously)
         Dim worker As New Threading.Thread(Sub()
             Try
                 token.ThrowIfCancellationRequested()
@@ -95,7 +95,7 @@ Friend NotInheritable Class SilaReportStudioWorker
         Try
             token.ThrowIfCancellationRequested()
             Dim sessionId = CType(request("SessionID"), Guid)
-            Dim context = SilaReportStudioContext.CaptureWeb(source, sessionId)
+            Dim context = VelratoReportStudioContext.CaptureWeb(source, sessionId)
             ' The session must still be valid and must belong to the user who queued the request.
             If Not context.CaptureValid OrElse context.Actor <> Convert.ToInt64(request("UserNo"), CultureInfo.InvariantCulture) Then Throw New UnauthorizedAccessException("جلسة الطلب غير صالحة.")
             ' This snapshot is taken before any work starts. IsCurrent later tells whether the
@@ -137,13 +137,13 @@ Friend NotInheritable Class SilaReportStudioWorker
             Case "save", "share", "restore", "favorite"
                 result = SilaReportStudioRepository.Execute(context, action, payload, requestID)
             Case "template_get"
-                result = SilaReportStudioTemplates.PublicRead(context, payload)
+                result = VelratoReportStudioTemplates.PublicRead(context, payload)
             Case "template_save"
-                result = SilaReportStudioTemplates.Save(context, payload, requestID)
+                result = VelratoReportStudioTemplates.Save(context, payload, requestID)
             Case "template_restore"
-                result = SilaReportStudioTemplates.Restore(context, payload, requestID)
+                result = VelratoReportStudioTemplates.Restore(context, payload, requestID)
             Case "template_preview"
-                Dim target = SilaReportStudioTemplates.Resolve(context, CStr(payload("report_name")), payload.Value(Of Long)("sheet_id")), saved = CType(SilaReportStudioTemplates.Read(context, target, Nothing)("template"), JObject)
+                Dim target = VelratoReportStudioTemplates.Resolve(context, CStr(payload("report_name")), payload.Value(Of Long)("sheet_id")), saved = CType(VelratoReportStudioTemplates.Read(context, target, Nothing)("template"), JObject)
                 ' Revision is optional here. When it is given, it must equal the saved revision,
                 ' otherwise the request ends as CONFLICT.
                 If payload("revision") IsNot Nothing AndAlso payload.Value(Of Long)("revision") <> saved.Value(Of Long)("revision") Then Throw New DBConcurrencyException("تغير القالب؛ حدّث الإصدار الحالي.")

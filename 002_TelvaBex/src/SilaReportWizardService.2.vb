@@ -12,16 +12,16 @@ Partial Public Module SilaReportWizardService
 
         Select Case If(slotKey, "").Trim().ToLowerInvariant()
             Case "account", "mandob"
-                Dim refAccount As SilaEntityRef = SilaTreeResolver.LookupById(valueId, "account", logContext)
+                Dim refAccount As VelratoEntityRef = SilaTreeResolver.LookupById(valueId, "account", logContext)
                 If refAccount IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(refAccount.Name) Then Return refAccount.Name
             Case "store"
-                Dim refStore As SilaEntityRef = SilaStoreResolver.LookupById(valueId, logContext)
+                Dim refStore As VelratoEntityRef = SilaStoreResolver.LookupById(valueId, logContext)
                 If refStore IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(refStore.Name) Then Return refStore.Name
             Case "item"
-                Dim refItem As SilaEntityRef = SilaItemResolver.LookupById(valueId)
+                Dim refItem As VelratoEntityRef = SilaItemResolver.LookupById(valueId)
                 If refItem IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(refItem.Name) Then Return refItem.Name
             Case "cost_center"
-                Dim refCostCenter As SilaEntityRef = SilaCostCenterResolver.LookupById(valueId, logContext)
+                Dim refCostCenter As VelratoEntityRef = SilaCostCenterResolver.LookupById(valueId, logContext)
                 If refCostCenter IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(refCostCenter.Name) Then Return refCostCenter.Name
         End Select
 

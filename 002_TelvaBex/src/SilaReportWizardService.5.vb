@@ -180,7 +180,7 @@ Partial Public NotInheritable Class SilaReportWizardService
     ''' <summary>
     ''' وصف الفترة بصيغة "من إلى" مختصرة.
     ''' </summary>
-    Private Shared Function BuildCleanDateRangeDescription(ByVal range As SilaPlanDateRange, ByVal periodKey As String) As String
+    Private Shared Function BuildCleanDateRangeDescription(ByVal range As VelratoPlanDateRange, ByVal periodKey As String) As String
         If range Is Nothing OrElse String.IsNullOrWhiteSpace(range.From) Then
             Return U("الفترة المحددة")
         End If

@@ -70,7 +70,7 @@ Public Class SilaReportWizardDraft
     Public Property OptionLabel As String = ""
     Public Property Stage As String = ""
     Public Property PeriodKey As String = ""
-    Public Property DateRange As New SilaPlanDateRange()
+    Public Property DateRange As New VelratoPlanDateRange()
     Public Property PendingSlotIndex As Integer = 0
     Public Property Slots As New List(Of SilaReportWizardSlot)()
     Public Property OriginalText As String = ""
@@ -89,8 +89,8 @@ End Class
 Public Class SilaEntityResolutionResult
     Public Property EntityType As String = ""
     Public Property SourceText As String = ""
-    Public Property ResolvedEntity As SilaEntityRef = Nothing
-    Public Property Suggestions As New List(Of SilaSuggestionOption)()
+    Public Property ResolvedEntity As VelratoEntityRef = Nothing
+    Public Property Suggestions As New List(Of VelratoSuggestionOption)()
 
     Public Sub New()
     End Sub

@@ -139,7 +139,7 @@ Partial Public NotInheritable Class SilaReportWizardService
             plan.DateRange = draft.DateRange
         End If
 
-        For Each filter As SilaPlanFilter In BuildOptionFilters(option1, draft)
+        For Each filter As VelratoPlanFilter In BuildOptionFilters(option1, draft)
             plan.Filters.Add(filter)
         Next
 
@@ -291,7 +291,7 @@ Partial Public NotInheritable Class SilaReportWizardService
     End Function
 
     Private Shared Function ApplyManualPeriodAndContinue(pending As SilaPendingPlanSession, draft As SilaReportWizardDraft, periodText As String, logContext As SilaAiLogContext) As SilaProcessResult
-        Dim resolved As SilaPlanDateRange = SilaDateRangeResolver.Resolve(periodText, New SilaPlanDateRange(), logContext)
+        Dim resolved As VelratoPlanDateRange = SilaDateRangeResolver.Resolve(periodText, New VelratoPlanDateRange(), logContext)
         If resolved Is Nothing OrElse String.Equals(If(resolved.Kind, ""), "none", StringComparison.OrdinalIgnoreCase) Then
             SaveDraft(pending, draft, "report_wizard_period_manual")
             Return SilaProcessResult.CreateNeedUserPick("⚠️ لم أستطع فهم الفترة المدخلة." & " " & "شهر """ & " " & "أو" & " " & "اكتب مدة واضحة مثل: من 1 إلى 30 شهر 04" & ".", Nothing, pending)
@@ -422,19 +422,19 @@ Partial Public NotInheritable Class SilaReportWizardService
 
         Select Case key
             Case "account"
-                resolution = SilaTreeResolver.Resolve(New SilaEntityRef("account") With {.Text = value}, "account", logContext)
+                resolution = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = value}, "account", logContext)
 
             Case "store"
-                resolution = SilaStoreResolver.Resolve(New SilaEntityRef("store") With {.Text = value}, logContext)
+                resolution = SilaStoreResolver.Resolve(New VelratoEntityRef("store") With {.Text = value}, logContext)
 
             Case "item"
-                resolution = SilaItemResolver.Resolve(New SilaEntityRef("item") With {.Text = value}, logContext)
+                resolution = SilaItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = value}, logContext)
 
             Case "cost_center"
-                resolution = SilaCostCenterResolver.Resolve(New SilaEntityRef("cost_center") With {.Text = value}, logContext)
+                resolution = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {.Text = value}, logContext)
 
             Case "mandob"
-                resolution = SilaTreeResolver.Resolve(New SilaEntityRef("account") With {.Text = value}, "account", logContext)
+                resolution = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = value}, "account", logContext)
 
             Case "work_order"
                 Dim workOrderId As Integer = 0

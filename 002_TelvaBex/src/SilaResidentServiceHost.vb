@@ -63,7 +63,7 @@ Public NotInheritable Class SilaResidentServiceHost
         ' The service state is cached for 30 seconds. RetryNow clears the cache to force a fresh
         ' query.
         If Date.UtcNow - serviceCheckedUtc > TimeSpan.FromSeconds(30) Then
-            serviceRunning = SilaServiceInstaller.QueryState() = SilaServiceInstaller.ServiceState.Running
+            serviceRunning = VelratoServiceInstaller.QueryState() = VelratoServiceInstaller.ServiceState.Running
             serviceCheckedUtc = Date.UtcNow
         End If
         Return serviceRunning

@@ -11,10 +11,10 @@ Public NotInheritable Class SilaResolverEngine
     Private Sub New()
     End Sub
 
-    Public Shared Function Resolve(plan As SilaQueryPlan, chatId As Long, Optional logContext As SilaAiLogContext = Nothing) As SilaResolutionResult
+    Public Shared Function Resolve(plan As SilaQueryPlan, chatId As Long, Optional logContext As SilaAiLogContext = Nothing) As VelratoResolutionResult
         SilaAiRuntimeLogger.MarkStage(logContext, "resolution")
         Try
-            Dim result As New SilaResolutionResult()
+            Dim result As New VelratoResolutionResult()
 
             ' A null plan gives an empty plan with no ambiguity and no missing entity rather than
             ' an exception.
@@ -26,7 +26,7 @@ Public NotInheritable Class SilaResolverEngine
             Dim resolvedPlan As SilaQueryPlan = plan.ClonePlan()
             ' Ensures SilaDateRangeResolver always receives a non-null range.
             If resolvedPlan.DateRange Is Nothing Then
-                resolvedPlan.DateRange = New SilaPlanDateRange()
+                resolvedPlan.DateRange = New VelratoPlanDateRange()
             End If
 
             resolvedPlan.DateRange = SilaDateRangeResolver.Resolve(resolvedPlan.UserText, resolvedPlan.DateRange, logContext)
@@ -104,7 +104,7 @@ Public NotInheritable Class SilaResolverEngine
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
 
         Dim normalizedEntityType = If(entityType, "").Trim().ToLowerInvariant()
-        Dim selectedEntity As SilaEntityRef = Nothing
+        Dim selectedEntity As VelratoEntityRef = Nothing
 
         Select Case normalizedEntityType
             Case "item"
@@ -160,7 +160,7 @@ Public NotInheritable Class SilaResolverEngine
     ''' is not resolved again. NumberStyles.Any accepts values such as "12" or " 12.0 ", while a
     ''' non-numeric value falls through to name matching.
     ''' </summary>
-    Private Shared Sub ResolveCostCenter(plan As SilaQueryPlan, result As SilaResolutionResult, logContext As SilaAiLogContext)
+    Private Shared Sub ResolveCostCenter(plan As SilaQueryPlan, result As VelratoResolutionResult, logContext As SilaAiLogContext)
         If plan Is Nothing OrElse plan.Entities Is Nothing OrElse plan.Entities.CostCenter Is Nothing Then Exit Sub
 
         Dim existingFilterValue = SilaSqlFilterBuilder.GetFilterValue(plan, "tree_cost_id")
@@ -202,7 +202,7 @@ Public NotInheritable Class SilaResolverEngine
         result.MissingRequiredEntityMessage = "لم أجد مركز تكلفة مطابقاً للاسم المذكور."
     End Sub
 
-    Private Shared Sub ResolveBarcodeThenItem(plan As SilaQueryPlan, result As SilaResolutionResult, logContext As SilaAiLogContext)
+    Private Shared Sub ResolveBarcodeThenItem(plan As SilaQueryPlan, result As VelratoResolutionResult, logContext As SilaAiLogContext)
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
 
         If SilaBusinessRules.IsItemListQuery(plan) Then
@@ -218,7 +218,7 @@ Public NotInheritable Class SilaResolverEngine
             ' when barcodeValue is empty.
             If barcodeValue <> "" AndAlso Not SilaBusinessRules.IsLikelyBarcodeValue(barcodeValue) Then
                 If plan.Entities.Item Is Nothing Then
-                    plan.Entities.Item = New SilaEntityRef("item")
+                    plan.Entities.Item = New VelratoEntityRef("item")
                 End If
                 If Not plan.Entities.Item.HasUserValue() Then
                     plan.Entities.Item.Text = barcodeValue
@@ -262,7 +262,7 @@ Public NotInheritable Class SilaResolverEngine
         End If
     End Sub
 
-    Private Shared Sub ResolveCustomer(plan As SilaQueryPlan, result As SilaResolutionResult, Optional logContext As SilaAiLogContext = Nothing)
+    Private Shared Sub ResolveCustomer(plan As SilaQueryPlan, result As VelratoResolutionResult, Optional logContext As SilaAiLogContext = Nothing)
         If plan.Entities Is Nothing OrElse plan.Entities.Customer Is Nothing Then Exit Sub
 
         ' In the accounts domain the customer is handled through the account, so its need is
@@ -287,7 +287,7 @@ Public NotInheritable Class SilaResolverEngine
         End If
     End Sub
 
-    Private Shared Sub ResolveAccount(plan As SilaQueryPlan, result As SilaResolutionResult, Optional logContext As SilaAiLogContext = Nothing)
+    Private Shared Sub ResolveAccount(plan As SilaQueryPlan, result As VelratoResolutionResult, Optional logContext As SilaAiLogContext = Nothing)
         If plan.Entities Is Nothing Then Exit Sub
 
         ' Multi-account reports in the accounts domain need no single account. An existing group
@@ -353,7 +353,7 @@ Public NotInheritable Class SilaResolverEngine
     ''' A store with no match is reported as missing, but Resolve still runs the document type step
     ''' after it.
     ''' </summary>
-    Private Shared Sub ResolveStore(plan As SilaQueryPlan, result As SilaResolutionResult, logContext As SilaAiLogContext)
+    Private Shared Sub ResolveStore(plan As SilaQueryPlan, result As VelratoResolutionResult, logContext As SilaAiLogContext)
         If plan.Entities Is Nothing OrElse plan.Entities.Store Is Nothing OrElse Not plan.Entities.Store.HasUserValue() Then Exit Sub
         If HasResolvedEntity(plan.Entities.Store) Then
             RemoveNeedResolution(plan, "store")
@@ -376,7 +376,7 @@ Public NotInheritable Class SilaResolverEngine
     ''' Runs only for invoice or receipt plans that still list document_type or sheet as needing
     ''' resolution.
     ''' </summary>
-    Private Shared Sub ResolveDocumentType(plan As SilaQueryPlan, result As SilaResolutionResult, logContext As SilaAiLogContext)
+    Private Shared Sub ResolveDocumentType(plan As SilaQueryPlan, result As VelratoResolutionResult, logContext As SilaAiLogContext)
         If plan Is Nothing OrElse Not (SilaBusinessRules.IsInvoicesPlan(plan) OrElse SilaBusinessRules.IsReceiptsPlan(plan)) Then Exit Sub
         If plan.NeedsResolution Is Nothing OrElse Not plan.NeedsResolution.Exists(Function(item) String.Equals(If(item, ""), "document_type", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(If(item, ""), "sheet", StringComparison.OrdinalIgnoreCase)) Then Exit Sub
         Dim existingFilterValue = SilaSqlFilterBuilder.GetFilterValue(plan, "document_type")
@@ -437,7 +437,7 @@ Public NotInheritable Class SilaResolverEngine
     ''' and the missing fields were cleared, or group suggestions were put in the missing message.
     ''' Suggestions go out as text rather than an ambiguity, so FollowupMode is not set to pick_one.
     ''' </summary>
-    Private Shared Function TryApplyAccountGroupScopeFallback(plan As SilaQueryPlan, result As SilaResolutionResult, accountText As String, logContext As SilaAiLogContext) As Boolean
+    Private Shared Function TryApplyAccountGroupScopeFallback(plan As SilaQueryPlan, result As VelratoResolutionResult, accountText As String, logContext As SilaAiLogContext) As Boolean
         If plan Is Nothing OrElse result Is Nothing Then Return False
         If Not String.Equals(If(plan.Domain, ""), "accounts", StringComparison.OrdinalIgnoreCase) Then Return False
         If Not IsAccountBalanceReportLikeRequest(plan) Then Return False
@@ -516,7 +516,7 @@ Public NotInheritable Class SilaResolverEngine
     ''' HasAccountGroupScopeFilter recognises, so a later pass skips the fallback.
     ''' </summary>
     Private Shared Sub ApplyAccountGroupScopeToPlan(plan As SilaQueryPlan, groupName As String, logContext As SilaAiLogContext)
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
         If plan.RequestedFields Is Nothing Then plan.RequestedFields = New List(Of String)()
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
 
@@ -543,7 +543,7 @@ Public NotInheritable Class SilaResolverEngine
     ''' none matches.
     ''' </summary>
     Private Shared Sub SetOrAddFilter(plan As SilaQueryPlan, fieldName As String, operatorName As String, value As String)
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
 
         For Each filterItem In plan.Filters
             If filterItem Is Nothing Then Continue For
@@ -554,7 +554,7 @@ Public NotInheritable Class SilaResolverEngine
             End If
         Next
 
-        plan.Filters.Add(New SilaPlanFilter() With {
+        plan.Filters.Add(New VelratoPlanFilter() With {
             .Field = fieldName,
             .Operator = operatorName,
             .Value = value
@@ -659,12 +659,12 @@ ORDER BY LTRIM(RTRIM(TreeName_3))"
     ''' The same ambiguity object goes into both the result and plan lists. Null options become an
     ''' empty list.
     ''' </summary>
-    Private Shared Sub AddAmbiguity(result As SilaResolutionResult, plan As SilaQueryPlan, entityType As String, sourceText As String, reason As String, options As List(Of SilaSuggestionOption))
-        Dim ambiguity As New SilaPlanAmbiguity() With {
+    Private Shared Sub AddAmbiguity(result As VelratoResolutionResult, plan As SilaQueryPlan, entityType As String, sourceText As String, reason As String, options As List(Of VelratoSuggestionOption))
+        Dim ambiguity As New VelratoPlanAmbiguity() With {
             .EntityType = entityType,
             .SourceText = sourceText,
             .Reason = reason,
-            .Options = If(options, New List(Of SilaSuggestionOption)())
+            .Options = If(options, New List(Of VelratoSuggestionOption)())
         }
 
         result.HasAmbiguity = True
@@ -677,7 +677,7 @@ ORDER BY LTRIM(RTRIM(TreeName_3))"
     ''' Positive integer text gets the item-number message. Zero, negative or non-integer text such
     ''' as "12.5" gets the quoted-name message.
     ''' </summary>
-    Private Shared Function BuildMissingRequiredEntityMessage(entityType As String, entityRef As SilaEntityRef) As String
+    Private Shared Function BuildMissingRequiredEntityMessage(entityType As String, entityRef As VelratoEntityRef) As String
         If If(entityType, "").Trim().ToLowerInvariant() = "item" AndAlso entityRef IsNot Nothing AndAlso entityRef.HasUserValue() Then
             Dim rawItemRef = FirstEntityValue(entityRef)
             If rawItemRef <> "" Then
@@ -714,14 +714,14 @@ ORDER BY LTRIM(RTRIM(TreeName_3))"
     ''' <summary>
     ''' The Resolved flag and a positive Id are both required; an Id alone does not count.
     ''' </summary>
-    Private Shared Function HasResolvedEntity(entityRef As SilaEntityRef) As Boolean
+    Private Shared Function HasResolvedEntity(entityRef As VelratoEntityRef) As Boolean
         Return entityRef IsNot Nothing AndAlso entityRef.Resolved AndAlso entityRef.Id.HasValue AndAlso entityRef.Id.Value > 0
     End Function
 
     ''' <summary>
     ''' Text wins over Name, then Code; the value is trimmed, and "" is returned when all are blank.
     ''' </summary>
-    Private Shared Function FirstEntityValue(entityRef As SilaEntityRef) As String
+    Private Shared Function FirstEntityValue(entityRef As VelratoEntityRef) As String
         If entityRef Is Nothing Then Return ""
 
         If Not String.IsNullOrWhiteSpace(entityRef.Text) Then Return entityRef.Text.Trim()
@@ -733,7 +733,7 @@ ORDER BY LTRIM(RTRIM(TreeName_3))"
     ''' <summary>
     ''' Empties the barcode in place so it no longer carries the value moved to the item.
     ''' </summary>
-    Private Shared Sub ClearEntity(entityRef As SilaEntityRef)
+    Private Shared Sub ClearEntity(entityRef As VelratoEntityRef)
         If entityRef Is Nothing Then Exit Sub
         entityRef.Text = ""
         entityRef.Name = ""

@@ -255,7 +255,7 @@ Public NotInheritable Class SilaRfqService
             Dim qtyLines As New Dictionary(Of Long, Decimal)()
             Dim priceLines As New Dictionary(Of Long, Decimal)()
             For Each selected In group
-                Dim line As SilaOrderLineProgress = Nothing
+                Dim line As VelratoOrderLineProgress = Nothing
                 ' Lines that are already fully ordered are skipped. The chosen supplier gets the
                 ' whole remaining quantity.
                 If lines.TryGetValue(selected.Key, line) AndAlso line.RemainingToOrder > 0 Then

@@ -15,6 +15,6 @@ Public NotInheritable Class SilaRfqSupplierQuote
 End Class
 
 Public NotInheritable Class SilaRfqGenerateResult
-    ReadOnly Property Orders As New List(Of SilaOrderCreateResult)
+    ReadOnly Property Orders As New List(Of VelratoOrderCreateResult)
     Property Message As String = String.Empty
 End Class

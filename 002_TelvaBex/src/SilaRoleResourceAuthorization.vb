@@ -18,8 +18,8 @@ Public NotInheritable Class SilaRoleResourceAuthorization
     ''' A user override is applied last.
     ''' </summary>
     Public Shared Function Decide(userNo As Long, roles As IEnumerable(Of SilaRoleResourceInput),
-                                  definition As SilaPermissionDefinition, enforcementEnabled As Boolean,
-                                  context As SilaPermissionContext, userOverride As SilaPermissionEffect?,
+                                  definition As VelratoPermissionDefinition, enforcementEnabled As Boolean,
+                                  context As VelratoPermissionContext, userOverride As SilaPermissionEffect?,
                                   Optional legacyDefaultAllowed As Boolean = False) _
                                   As SilaRoleResourceDecision
         ' RoleDeny stays as the reason when no role qualifies and no later step replaces it.
@@ -170,7 +170,7 @@ Public NotInheritable Class SilaRoleResourceAuthorization
     ''' </summary>
     Private Shared Function RoleLegacyCapacity(
         role As SilaRoleResourceInput,
-        definition As SilaPermissionDefinition,
+        definition As VelratoPermissionDefinition,
         legacyDefaultAllowed As Boolean) As Boolean
         If role Is Nothing OrElse definition Is Nothing Then Return False
 
@@ -231,10 +231,10 @@ Public NotInheritable Class SilaRoleResourceAuthorization
     ''' </summary>
     Friend Shared Function RoleActionAllowed(
         role As SilaRoleResourceInput,
-        definition As SilaPermissionDefinition,
+        definition As VelratoPermissionDefinition,
         enforcementEnabled As Boolean,
         legacyDefaultAllowed As Boolean,
-        Optional prior As SilaPriorPolicySnapshot = Nothing) As Boolean
+        Optional prior As VelratoPriorPolicySnapshot = Nothing) As Boolean
         Dim effective = SilaPermissionActionContract.ResolveForAuthorization(role, definition)
         Return RoleActionCore(role, effective, enforcementEnabled, legacyDefaultAllowed,
             prior IsNot Nothing, prior IsNot Nothing AndAlso prior.HistoricalC, prior IsNot Nothing AndAlso prior.HistoricalS)
@@ -242,7 +242,7 @@ Public NotInheritable Class SilaRoleResourceAuthorization
 
     Friend Shared Function RoleActionForEditor(
         role As SilaRoleResourceInput,
-        definition As SilaPermissionDefinition,
+        definition As VelratoPermissionDefinition,
         enforcementEnabled As Boolean,
         oldSchemaReady As Boolean,
         priorAnyRow As Boolean,
@@ -260,7 +260,7 @@ Public NotInheritable Class SilaRoleResourceAuthorization
     ''' </summary>
     Private Shared Function RoleActionCore(
         role As SilaRoleResourceInput,
-        definition As SilaPermissionDefinition,
+        definition As VelratoPermissionDefinition,
         enforcementEnabled As Boolean,
         legacyDefaultAllowed As Boolean,
         usePriorPolicy As Boolean,
@@ -302,9 +302,9 @@ Public NotInheritable Class SilaRoleResourceAuthorization
     ''' </summary>
     Private Shared Function RoleActionReason(
         role As SilaRoleResourceInput,
-        definition As SilaPermissionDefinition,
+        definition As VelratoPermissionDefinition,
         enforcementEnabled As Boolean,
-        Optional prior As SilaPriorPolicySnapshot = Nothing) As String
+        Optional prior As VelratoPriorPolicySnapshot = Nothing) As String
         If role.ReviewedResources.Contains(definition.ResourceKey) Then
             Return If(enforcementEnabled, "RoleProfile", "ShadowRoleProfile")
         End If
@@ -341,7 +341,7 @@ Public NotInheritable Class SilaRoleResourceAuthorization
         Dim resource As String = If(resourceKey, String.Empty).Trim()
         ' Actions are lowercased and looked up as resource.action.
         Dim action As String = If(actionName, String.Empty).Trim().ToLowerInvariant()
-        Dim definition As SilaPermissionDefinition = Nothing
+        Dim definition As VelratoPermissionDefinition = Nothing
 
         If resource = String.Empty Then
             result.Failed = True

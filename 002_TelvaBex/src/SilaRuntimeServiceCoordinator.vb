@@ -16,7 +16,7 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
     End Sub
 
     Public Shared Sub StartCompanyScope()
-        Dim information = SilaSessionContext.Refresh(0L)
+        Dim information = VelratoSessionContext.Refresh(0L)
         ' For example, "SRV01|A_TelvaBex". It is compared case-insensitively, so reopening the
         ' same company restarts nothing, including RequestGate.Resume.
         Dim scopeKey = information.ServerName & "|" & information.DatabaseName
@@ -101,7 +101,7 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
 
     Public Shared Sub StartUserScope(ByVal mainForm As FrmMain)
         If mainForm Is Nothing OrElse mainForm.IsDisposed Then Return
-        Dim information = SilaSessionContext.Current
+        Dim information = VelratoSessionContext.Current
         SyncLock SyncRoot
             ' For the same user, services are only re-enabled, and deferred startup is not
             ' repeated.
@@ -144,7 +144,7 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
             CancelCompanyWarmup()
             _companyScopeKey = String.Empty
             _userScopeKey = String.Empty
-            SilaSessionContext.Clear()
+            VelratoSessionContext.Clear()
             SilaWorkspaceReferenceCache.Invalidate()
             SilaReadOnlyDataLoader.ClearSessionCache()
         End SyncLock

@@ -61,7 +61,7 @@ Public NotInheritable Class SilaSalesReconciliationAnalyzer
             })
 
         ' ResolveDateRange may return Nothing. The draft then stores empty dates.
-        Dim range As SilaPlanDateRange = SilaAccountingInsightService.ResolveDateRange(cleanText, logContext)
+        Dim range As VelratoPlanDateRange = SilaAccountingInsightService.ResolveDateRange(cleanText, logContext)
         Dim draft As New SalesReconciliationDraft With {
             .UserText = cleanText,
             .RevenueAccountText = ExtractRevenueAccountText(cleanText, invoiceKind, inventoryCostMode),
@@ -389,7 +389,7 @@ Public NotInheritable Class SilaSalesReconciliationAnalyzer
             sb.AppendLine("اكتب اسم الدفتر بشكل أدق، أو أعد الطلب بدون دفتر لتحليل كل الدفاتر المسموحة من نفس النوع.")
             sb.AppendLine()
             sb.AppendLine("اقتراحات الدفاتر:")
-            For Each item As SilaSuggestionOption In sheetResult.Suggestions
+            For Each item As VelratoSuggestionOption In sheetResult.Suggestions
                 If item IsNot Nothing Then
                     sb.AppendLine("- " & item.EntityId.ToString(CultureInfo.InvariantCulture) & " - " & item.Label)
                 End If
@@ -410,13 +410,13 @@ Public NotInheritable Class SilaSalesReconciliationAnalyzer
     Private Shared Function BuildResultForDraft(chatId As Long, draft As SalesReconciliationDraft, pickedRevenueAccountId As Integer?, logContext As SilaAiLogContext) As SilaProcessResult
         If draft Is Nothing Then Return SilaProcessResult.CreateFailure("تعذر تجهيز طلب مطابقة الفواتير مع الحساب.", "")
 
-        Dim revenueAccount As SilaEntityRef = Nothing
+        Dim revenueAccount As VelratoEntityRef = Nothing
         ' An id of zero or less counts as no pick, and the account is resolved from the text
         ' again.
         If pickedRevenueAccountId.HasValue AndAlso pickedRevenueAccountId.Value > 0 Then
             revenueAccount = SilaTreeResolver.LookupById(pickedRevenueAccountId.Value, "account", logContext)
         Else
-            Dim accountResolution As SilaEntityResolutionResult = SilaTreeResolver.Resolve(New SilaEntityRef("account") With {.Text = draft.RevenueAccountText}, "account", logContext)
+            Dim accountResolution As SilaEntityResolutionResult = SilaTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = draft.RevenueAccountText}, "account", logContext)
             If accountResolution IsNot Nothing AndAlso accountResolution.IsResolved Then
                 revenueAccount = accountResolution.ResolvedEntity
             ElseIf accountResolution IsNot Nothing AndAlso accountResolution.Suggestions IsNot Nothing AndAlso accountResolution.Suggestions.Count > 0 Then
@@ -438,7 +438,7 @@ Public NotInheritable Class SilaSalesReconciliationAnalyzer
 
         ' The range is rebuilt from the draft's date strings. A draft restored from a pending pick
         ' therefore uses the same period as the original message.
-        Dim range As New SilaPlanDateRange With {
+        Dim range As New VelratoPlanDateRange With {
             .From = draft.FromDate,
             .To = draft.ToDate
         }
@@ -490,7 +490,7 @@ Public NotInheritable Class SilaSalesReconciliationAnalyzer
     ''' ProcessPendingRevenueAccountPick. Renaming a draft property loses that value for sessions
     ''' already waiting. The session expires 15 minutes after creation, in local time.
     ''' </summary>
-    Private Shared Function BuildRevenueAccountPicker(chatId As Long, draft As SalesReconciliationDraft, options As List(Of SilaSuggestionOption), logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function BuildRevenueAccountPicker(chatId As Long, draft As SalesReconciliationDraft, options As List(Of VelratoSuggestionOption), logContext As SilaAiLogContext) As SilaProcessResult
         Dim pending As New SilaPendingPlanSession With {
             .ChatId = chatId,
             .UserText = draft.UserText,
@@ -517,7 +517,7 @@ Public NotInheritable Class SilaSalesReconciliationAnalyzer
         Return SilaProcessResult.CreateNeedUserPick(sb.ToString().Trim(), picker, pending)
     End Function
 
-    Private Shared Function LoadInvoiceSummary(draft As SalesReconciliationDraft, range As SilaPlanDateRange, logContext As SilaAiLogContext) As DataRow
+    Private Shared Function LoadInvoiceSummary(draft As SalesReconciliationDraft, range As VelratoPlanDateRange, logContext As SilaAiLogContext) As DataRow
         Dim parameters As New List(Of SqlParameter)()
         Dim conditions As List(Of String) = BuildInvoiceConditions(draft, range, parameters, True, True, True, "sales_reconciliation_invoice_summary", logContext)
         Dim fatoraBaseMatchExpression As String = BuildFatoraBaseMatchExpression("f", draft)
@@ -557,7 +557,7 @@ WHERE {String.Join(vbCrLf & "  AND ", conditions)}"
     ''' inventory-cost queries. The period and filters are those of the entry headers. QaidCount is
     ''' distinct because one entry has many lines.
     ''' </summary>
-    Private Shared Function LoadRevenueQaidSummary(draft As SalesReconciliationDraft, range As SilaPlanDateRange, revenueAccountId As Integer, logContext As SilaAiLogContext) As DataRow
+    Private Shared Function LoadRevenueQaidSummary(draft As SalesReconciliationDraft, range As VelratoPlanDateRange, revenueAccountId As Integer, logContext As SilaAiLogContext) As DataRow
         Dim parameters As New List(Of SqlParameter) From {
             New SqlParameter("@revenue_account_id", SqlDbType.Int) With {.Value = revenueAccountId}
         }
@@ -580,7 +580,7 @@ WHERE {String.Join(vbCrLf & "  AND ", conditions)}"
 
     Private Shared Function BuildInvoiceConditions(
         draft As SalesReconciliationDraft,
-        range As SilaPlanDateRange,
+        range As VelratoPlanDateRange,
         parameters As List(Of SqlParameter),
         includeWaitFilter As Boolean,
         includeDeleteFilter As Boolean,
@@ -675,7 +675,7 @@ WHERE {String.Join(vbCrLf & "  AND ", conditions)}"
         Return "(ISNULL(" & lineSum & ", 0) * ISNULL(NULLIF(" & alias_ & ".CurrSarf, 0), 1))"
     End Function
 
-    Private Shared Function LoadInvoiceAuditRows(draft As SalesReconciliationDraft, range As SilaPlanDateRange, revenueAccountId As Integer, logContext As SilaAiLogContext) As DataTable
+    Private Shared Function LoadInvoiceAuditRows(draft As SalesReconciliationDraft, range As VelratoPlanDateRange, revenueAccountId As Integer, logContext As SilaAiLogContext) As DataTable
         Dim parameters As New List(Of SqlParameter) From {
             New SqlParameter("@revenue_account_id", SqlDbType.Int) With {.Value = revenueAccountId}
         }
@@ -852,7 +852,7 @@ ORDER BY DocumentDate, FatoraID, DocumentType"
         Return If(SilaReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "sales_reconciliation_invoice_audit_by_fatora_id"), New DataTable())
     End Function
 
-    Private Shared Function LoadOrphanRevenueQaidAuditRows(draft As SalesReconciliationDraft, range As SilaPlanDateRange, revenueAccountId As Integer, logContext As SilaAiLogContext) As DataTable
+    Private Shared Function LoadOrphanRevenueQaidAuditRows(draft As SalesReconciliationDraft, range As VelratoPlanDateRange, revenueAccountId As Integer, logContext As SilaAiLogContext) As DataTable
         Dim parameters As New List(Of SqlParameter) From {
             New SqlParameter("@revenue_account_id", SqlDbType.Int) With {.Value = revenueAccountId}
         }
@@ -901,7 +901,7 @@ ORDER BY n.DocumentDate, q.QaidID"
     ''' only where a DocumentWait column exists. The date filter is on the header date. An alias
     ''' defaults only when Nothing is passed, not when it is blank.
     ''' </summary>
-    Private Shared Function BuildQaidConditions(range As SilaPlanDateRange, parameters As List(Of SqlParameter), qaidAlias As String, qaidNoAlias As String) As List(Of String)
+    Private Shared Function BuildQaidConditions(range As VelratoPlanDateRange, parameters As List(Of SqlParameter), qaidAlias As String, qaidNoAlias As String) As List(Of String)
         Dim qAlias As String = If(qaidAlias, "q")
         Dim nAlias As String = If(qaidNoAlias, "n")
 
@@ -926,8 +926,8 @@ ORDER BY n.DocumentDate, q.QaidID"
     ''' </summary>
     Private Shared Function BuildShortResponseMessage(
         draft As SalesReconciliationDraft,
-        range As SilaPlanDateRange,
-        revenueAccount As SilaEntityRef,
+        range As VelratoPlanDateRange,
+        revenueAccount As VelratoEntityRef,
         invoiceSummary As DataRow,
         qaidSummary As DataRow,
         issueRows As DataTable,
@@ -978,8 +978,8 @@ ORDER BY n.DocumentDate, q.QaidID"
     Private Shared Function BuildPdfReport(
         chatId As Long,
         draft As SalesReconciliationDraft,
-        range As SilaPlanDateRange,
-        revenueAccount As SilaEntityRef,
+        range As VelratoPlanDateRange,
+        revenueAccount As VelratoEntityRef,
         invoiceSummary As DataRow,
         qaidSummary As DataRow,
         issueRows As DataTable,
@@ -1282,13 +1282,13 @@ ORDER BY n.DocumentDate, q.QaidID"
         Return added
     End Function
 
-    Private Shared Function BuildInventoryCostResultForDraft(chatId As Long, draft As SalesReconciliationDraft, inventoryAccount As SilaEntityRef, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function BuildInventoryCostResultForDraft(chatId As Long, draft As SalesReconciliationDraft, inventoryAccount As VelratoEntityRef, logContext As SilaAiLogContext) As SilaProcessResult
         If draft Is Nothing Then Return SilaProcessResult.CreateFailure("تعذر تجهيز طلب مطابقة تكلفة المخزون.", "")
         If inventoryAccount Is Nothing OrElse Not inventoryAccount.Id.HasValue OrElse inventoryAccount.Id.Value <= 0 Then
             Return SilaProcessResult.CreateFailure("تعذر تحديد حساب المخزون المطلوب للمطابقة.", "")
         End If
 
-        Dim range As New SilaPlanDateRange With {
+        Dim range As New VelratoPlanDateRange With {
             .From = draft.FromDate,
             .To = draft.ToDate
         }
@@ -1333,7 +1333,7 @@ ORDER BY n.DocumentDate, q.QaidID"
             "application/pdf")
     End Function
 
-    Private Shared Function LoadInventoryCostInvoiceSummary(draft As SalesReconciliationDraft, range As SilaPlanDateRange, logContext As SilaAiLogContext) As DataRow
+    Private Shared Function LoadInventoryCostInvoiceSummary(draft As SalesReconciliationDraft, range As VelratoPlanDateRange, logContext As SilaAiLogContext) As DataRow
         Dim parameters As New List(Of SqlParameter)()
         Dim conditions As List(Of String) = BuildInvoiceConditions(draft, range, parameters, True, True, True, "inventory_account_recon_invoice_cost_summary", logContext)
         ' Lines are joined directly here, so the header repeats per line. InvoiceCount therefore
@@ -1355,7 +1355,7 @@ WHERE {String.Join(vbCrLf & "  AND ", conditions)}"
         Return Nothing
     End Function
 
-    Private Shared Function LoadInventoryCostQaidSummary(draft As SalesReconciliationDraft, range As SilaPlanDateRange, inventoryAccountId As Integer, logContext As SilaAiLogContext) As DataRow
+    Private Shared Function LoadInventoryCostQaidSummary(draft As SalesReconciliationDraft, range As VelratoPlanDateRange, inventoryAccountId As Integer, logContext As SilaAiLogContext) As DataRow
         Dim parameters As New List(Of SqlParameter) From {
             New SqlParameter("@inventory_account_id", SqlDbType.Int) With {.Value = inventoryAccountId}
         }
@@ -1397,7 +1397,7 @@ OPTION (MAXRECURSION 32)"
     ''' also matched within 0.001. Balance and subtree amount are summed over every line of each
     ''' linked entry.
     ''' </summary>
-    Private Shared Function LoadInventoryCostIssueRows(draft As SalesReconciliationDraft, range As SilaPlanDateRange, inventoryAccountId As Integer, logContext As SilaAiLogContext) As DataTable
+    Private Shared Function LoadInventoryCostIssueRows(draft As SalesReconciliationDraft, range As VelratoPlanDateRange, inventoryAccountId As Integer, logContext As SilaAiLogContext) As DataTable
         Dim parameters As New List(Of SqlParameter) From {
             New SqlParameter("@inventory_account_id", SqlDbType.Int) With {.Value = inventoryAccountId}
         }
@@ -1510,7 +1510,7 @@ OPTION (MAXRECURSION 32)"
         Return If(SilaReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, "inventory_account_recon_invoice_cost_audit"), New DataTable())
     End Function
 
-    Private Shared Function LoadOrphanInventoryAccountQaidRows(draft As SalesReconciliationDraft, range As SilaPlanDateRange, inventoryAccountId As Integer, logContext As SilaAiLogContext) As DataTable
+    Private Shared Function LoadOrphanInventoryAccountQaidRows(draft As SalesReconciliationDraft, range As VelratoPlanDateRange, inventoryAccountId As Integer, logContext As SilaAiLogContext) As DataTable
         Dim parameters As New List(Of SqlParameter) From {
             New SqlParameter("@inventory_account_id", SqlDbType.Int) With {.Value = inventoryAccountId},
             New SqlParameter("@invoice_document_type", SqlDbType.Int) With {.Value = If(draft Is Nothing OrElse draft.InvoiceDocumentType <= 0, 1, draft.InvoiceDocumentType)}
@@ -1563,8 +1563,8 @@ OPTION (MAXRECURSION 32)"
     ''' </summary>
     Private Shared Function BuildInventoryCostShortMessage(
         draft As SalesReconciliationDraft,
-        range As SilaPlanDateRange,
-        inventoryAccount As SilaEntityRef,
+        range As VelratoPlanDateRange,
+        inventoryAccount As VelratoEntityRef,
         invoiceSummary As DataRow,
         qaidSummary As DataRow,
         issueRows As DataTable,
@@ -1609,8 +1609,8 @@ OPTION (MAXRECURSION 32)"
     Private Shared Function BuildInventoryCostPdfReport(
         chatId As Long,
         draft As SalesReconciliationDraft,
-        range As SilaPlanDateRange,
-        inventoryAccount As SilaEntityRef,
+        range As VelratoPlanDateRange,
+        inventoryAccount As VelratoEntityRef,
         invoiceSummary As DataRow,
         qaidSummary As DataRow,
         issueRows As DataTable,
@@ -1733,7 +1733,7 @@ OPTION (MAXRECURSION 32)"
     ''' Falls back to the draft's account text, then to a fixed inventory label, when the account
     ''' has no label.
     ''' </summary>
-    Private Shared Function BuildInventoryCostTitle(draft As SalesReconciliationDraft, account As SilaEntityRef) As String
+    Private Shared Function BuildInventoryCostTitle(draft As SalesReconciliationDraft, account As VelratoEntityRef) As String
         Dim kind As String = If(draft Is Nothing OrElse String.IsNullOrWhiteSpace(draft.InvoiceKindLabel), "الفواتير", draft.InvoiceKindLabel)
         Dim accountLabel As String = BuildAccountLabel(account)
         If accountLabel = "" AndAlso draft IsNot Nothing Then accountLabel = draft.RevenueAccountText
@@ -1744,7 +1744,7 @@ OPTION (MAXRECURSION 32)"
     ''' <summary>
     ''' Same fallback as the inventory title, ending in a generic account label.
     ''' </summary>
-    Private Shared Function BuildReportTitle(draft As SalesReconciliationDraft, account As SilaEntityRef) As String
+    Private Shared Function BuildReportTitle(draft As SalesReconciliationDraft, account As VelratoEntityRef) As String
         Dim kind As String = If(draft Is Nothing OrElse String.IsNullOrWhiteSpace(draft.InvoiceKindLabel), "الفواتير", draft.InvoiceKindLabel)
         Dim accountLabel As String = BuildAccountLabel(account)
         If accountLabel = "" AndAlso draft IsNot Nothing Then accountLabel = draft.RevenueAccountText
@@ -1789,7 +1789,7 @@ OPTION (MAXRECURSION 32)"
     ''' an empty name gives "4101", and only id 12 gives "#12". An empty result makes the title
     ''' builders fall back to the draft's account text.
     ''' </summary>
-    Private Shared Function BuildAccountLabel(account As SilaEntityRef) As String
+    Private Shared Function BuildAccountLabel(account As VelratoEntityRef) As String
         If account Is Nothing Then Return ""
         Dim code As String = If(account.Code, "").Trim()
         Dim name As String = If(account.Name, "").Trim()

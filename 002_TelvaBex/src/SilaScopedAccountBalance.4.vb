@@ -336,7 +336,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
     End Function
 
     Private Shared Function CurrentSessionKey() As String
-        Dim session = SilaSessionContext.Current
+        Dim session = VelratoSessionContext.Current
         Return If(session Is Nothing, String.Empty, session.CacheKey)
     End Function
 

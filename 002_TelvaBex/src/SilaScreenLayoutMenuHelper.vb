@@ -41,8 +41,8 @@ Public Module SilaScreenLayoutMenuHelper
     Private ReadOnly DefaultRestoreAttemptedContextKeys As New HashSet(Of String)
     Private ReadOnly RestoredDefaultContextKeys As New HashSet(Of String)
     Private ReadOnly OriginalLayouts As New Dictionary(Of Integer, Byte())
-    Private ReadOnly ContextsByView As New Dictionary(Of Integer, SilaScreenLayoutService.ScreenLayoutContext)
-    Private ReadOnly ContextsByForm As New Dictionary(Of Form, List(Of SilaScreenLayoutService.ScreenLayoutContext))
+    Private ReadOnly ContextsByView As New Dictionary(Of Integer, VelratoScreenLayoutService.ScreenLayoutContext)
+    Private ReadOnly ContextsByForm As New Dictionary(Of Form, List(Of VelratoScreenLayoutService.ScreenLayoutContext))
     Private Started As Boolean = False
     Private ReadOnly AttachedForms As New HashSet(Of Form)
     Private ReadOnly KeysByForm As New Dictionary(Of Form, HashSet(Of Integer))
@@ -75,7 +75,7 @@ Public Module SilaScreenLayoutMenuHelper
     Public Sub Start()
         If Started Then Return
         Started = True
-        Try : SilaScreenLayoutService.EnsureTable() : Catch : End Try
+        Try : VelratoScreenLayoutService.EnsureTable() : Catch : End Try
         ScanOpenForms()
         ScanTimer = New Timer()
         ScanTimer.Interval = If(SilaWorkspacePerformanceOptions.EnablePerformanceTrace, 500, 1500)
@@ -332,7 +332,7 @@ Public Module SilaScreenLayoutMenuHelper
         If context Is Nothing Then context = CreateLooseContext(ownerForm, view)
         If context Is Nothing Then Return
         RestoreOriginalOnly(context)
-        SilaScreenLayoutService.DeleteDefaultLayout(context)
+        VelratoScreenLayoutService.DeleteDefaultLayout(context)
         ForgetRestoreAttempt(context)
         ' Callers read this name as the built-in layout name.
         context.CurrentLayoutName = "الإفتراضي"
@@ -449,7 +449,7 @@ Public Module SilaScreenLayoutMenuHelper
                 controlName = If(grid IsNot Nothing, grid.Name,
                     If(gridView.GridControl IsNot Nothing, gridView.GridControl.Name, gridView.Name))
             End If
-            Dim context = SilaScreenLayoutService.CreateContext(ownerForm, gridView, "GridView", controlName, gridView.Name)
+            Dim context = VelratoScreenLayoutService.CreateContext(ownerForm, gridView, "GridView", controlName, gridView.Name)
             RegisterContext(viewId, context)
             ' The untouched layout is captured before any saved default is queued, so Reset
             ' returns to the designer layout and not to a restored one. Only the first capture per
@@ -522,31 +522,31 @@ Public Module SilaScreenLayoutMenuHelper
         ' Columns added later get minimum widths through ScheduleMinWidth. This lambda cannot be
         ' removed, so it stays for the life of the TreeList.
         AddHandler treeList.Columns.CollectionChanged, Sub(columnsSender, columnsArgs) ScheduleMinWidth(treeList)
-        Dim context = SilaScreenLayoutService.CreateContext(ownerForm, treeList, "TreeList", treeList.Name, treeList.Name)
+        Dim context = VelratoScreenLayoutService.CreateContext(ownerForm, treeList, "TreeList", treeList.Name, treeList.Name)
         RegisterContext(viewId, context)
         CaptureOriginalLayout(viewId, treeList)
         SilaGridColumnMinWidthHelper.ApplyToView(treeList)
         RestoreDefaultLayoutLater(ownerForm, context)
     End Sub
 
-    Private Sub RegisterContext(key As Integer, context As SilaScreenLayoutService.ScreenLayoutContext)
+    Private Sub RegisterContext(key As Integer, context As VelratoScreenLayoutService.ScreenLayoutContext)
         If context Is Nothing Then Return
         ContextsByView(key) = context
-        If Not ContextsByForm.ContainsKey(context.OwnerForm) Then ContextsByForm(context.OwnerForm) = New List(Of SilaScreenLayoutService.ScreenLayoutContext)
+        If Not ContextsByForm.ContainsKey(context.OwnerForm) Then ContextsByForm(context.OwnerForm) = New List(Of VelratoScreenLayoutService.ScreenLayoutContext)
         If Not ContextsByForm(context.OwnerForm).Contains(context) Then ContextsByForm(context.OwnerForm).Add(context)
     End Sub
 
     Private Sub CaptureOriginalLayout(key As Integer, view As Object)
         If OriginalLayouts.ContainsKey(key) Then Return
         Try
-            Dim bytes = SilaScreenLayoutService.CaptureCurrentLayout(view)
+            Dim bytes = VelratoScreenLayoutService.CaptureCurrentLayout(view)
             ' An empty capture is not stored, and Reset then does nothing for that view.
             If bytes IsNot Nothing AndAlso bytes.Length > 0 Then OriginalLayouts(key) = bytes
         Catch
         End Try
     End Sub
 
-    Private Sub RestoreDefaultLayoutLater(ownerForm As Form, context As SilaScreenLayoutService.ScreenLayoutContext, Optional resetAttempt As Boolean = False)
+    Private Sub RestoreDefaultLayoutLater(ownerForm As Form, context As VelratoScreenLayoutService.ScreenLayoutContext, Optional resetAttempt As Boolean = False)
         If ownerForm Is Nothing OrElse context Is Nothing Then Return
         ' A context whose restore was already attempted is not queued again unless resetAttempt
         ' clears its markers first.
@@ -638,7 +638,7 @@ Public Module SilaScreenLayoutMenuHelper
     ''' Several DataSourceChanged events for one view before the queued call runs collapse into a
     ''' single reapply.
     ''' </summary>
-    Private Sub ReapplyAfterRebindLater(ownerForm As Form, context As SilaScreenLayoutService.ScreenLayoutContext)
+    Private Sub ReapplyAfterRebindLater(ownerForm As Form, context As VelratoScreenLayoutService.ScreenLayoutContext)
         If ownerForm Is Nothing OrElse context Is Nothing OrElse context.View Is Nothing Then Return
         Dim pendingKey = RuntimeHelpers.GetHashCode(context.View)
         If PendingRebindViews.Contains(pendingKey) Then Return
@@ -680,29 +680,29 @@ Public Module SilaScreenLayoutMenuHelper
         If context IsNot Nothing Then AddLayoutItemsToDxMenu(e.Menu, context)
     End Sub
 
-    Private Function FindContext(view As Object) As SilaScreenLayoutService.ScreenLayoutContext
+    Private Function FindContext(view As Object) As VelratoScreenLayoutService.ScreenLayoutContext
         If view Is Nothing Then Return Nothing
         Dim key = RuntimeHelpers.GetHashCode(view)
         If ContextsByView.ContainsKey(key) Then Return ContextsByView(key)
         Return Nothing
     End Function
 
-    Private Function CreateLooseContext(ownerForm As Form, view As Object) As SilaScreenLayoutService.ScreenLayoutContext
+    Private Function CreateLooseContext(ownerForm As Form, view As Object) As VelratoScreenLayoutService.ScreenLayoutContext
         If ownerForm Is Nothing OrElse view Is Nothing Then Return Nothing
         Dim gridView = TryCast(view, GridView)
         If gridView IsNot Nothing Then
             Dim controlName = gridView.Name
             If gridView.GridControl IsNot Nothing Then controlName = gridView.GridControl.Name
-            Return SilaScreenLayoutService.CreateContext(ownerForm, gridView, "GridView", controlName, gridView.Name)
+            Return VelratoScreenLayoutService.CreateContext(ownerForm, gridView, "GridView", controlName, gridView.Name)
         End If
         Dim treeList = TryCast(view, TreeList)
-        If treeList IsNot Nothing Then Return SilaScreenLayoutService.CreateContext(ownerForm, treeList, "TreeList", treeList.Name, treeList.Name)
+        If treeList IsNot Nothing Then Return VelratoScreenLayoutService.CreateContext(ownerForm, treeList, "TreeList", treeList.Name, treeList.Name)
         Return Nothing
     End Function
 
     Private Sub TryRestoreKnownFormContexts(ownerForm As Form)
         If ownerForm Is Nothing OrElse Not ContextsByForm.ContainsKey(ownerForm) Then Return
-        For Each context In New List(Of SilaScreenLayoutService.ScreenLayoutContext)(ContextsByForm(ownerForm))
+        For Each context In New List(Of VelratoScreenLayoutService.ScreenLayoutContext)(ContextsByForm(ownerForm))
             RestoreDefaultLayoutLater(ownerForm, context)
         Next
     End Sub
@@ -715,7 +715,7 @@ Public Module SilaScreenLayoutMenuHelper
         Return False
     End Function
 
-    Private Sub ForgetRestoreAttempt(context As SilaScreenLayoutService.ScreenLayoutContext)
+    Private Sub ForgetRestoreAttempt(context As VelratoScreenLayoutService.ScreenLayoutContext)
         If context IsNot Nothing Then context.PendingBranchRestore = Nothing
         Dim runtimeKey = CreateRuntimeRestoreKey(context)
         If String.IsNullOrWhiteSpace(runtimeKey) Then Return
@@ -723,16 +723,16 @@ Public Module SilaScreenLayoutMenuHelper
         RestoredDefaultContextKeys.Remove(runtimeKey)
     End Sub
 
-    Private Function CreateRuntimeRestoreKey(context As SilaScreenLayoutService.ScreenLayoutContext) As String
+    Private Function CreateRuntimeRestoreKey(context As VelratoScreenLayoutService.ScreenLayoutContext) As String
         ' An empty key turns off restore tracking for this context: TryRestoreDefaultOnce does
         ' nothing and ForgetRestoreAttempt removes nothing.
         If context Is Nothing OrElse context.View Is Nothing Then Return ""
-        Dim contextKey = SilaScreenLayoutService.CreateContextKey(context)
+        Dim contextKey = VelratoScreenLayoutService.CreateContextKey(context)
         If String.IsNullOrWhiteSpace(contextKey) Then Return ""
         Return RuntimeHelpers.GetHashCode(context.View).ToString() & "|" & contextKey
     End Function
 
-    Private Sub AddLayoutItemsToDxMenu(menu As DXPopupMenu, context As SilaScreenLayoutService.ScreenLayoutContext, Optional invokingView As Object = Nothing)
+    Private Sub AddLayoutItemsToDxMenu(menu As DXPopupMenu, context As VelratoScreenLayoutService.ScreenLayoutContext, Optional invokingView As Object = Nothing)
         RemoveLayoutDxItems(menu)
 
         Dim loadGroup As New DXSubMenuItem(TextLoad)
@@ -772,7 +772,7 @@ Public Module SilaScreenLayoutMenuHelper
 
     Private Function CreateDxCommand(caption As String,
                                      command As String,
-                                     context As SilaScreenLayoutService.ScreenLayoutContext,
+                                     context As VelratoScreenLayoutService.ScreenLayoutContext,
                                      invokingView As Object,
                                      Optional beginGroup As Boolean = False) As DXMenuItem
         Dim item As New DXMenuItem(caption, AddressOf LayoutDxMenuItem_Click)
@@ -848,11 +848,11 @@ Public Module SilaScreenLayoutMenuHelper
         Return icons
     End Function
 
-    Private Function SafeLoadLayouts(context As SilaScreenLayoutService.ScreenLayoutContext) As List(Of SilaScreenLayoutService.ScreenLayoutInfo)
+    Private Function SafeLoadLayouts(context As VelratoScreenLayoutService.ScreenLayoutContext) As List(Of VelratoScreenLayoutService.ScreenLayoutInfo)
         Try
-            Return SilaScreenLayoutService.LoadLayouts(context)
+            Return VelratoScreenLayoutService.LoadLayouts(context)
         Catch
-            Return New List(Of SilaScreenLayoutService.ScreenLayoutInfo)()
+            Return New List(Of VelratoScreenLayoutService.ScreenLayoutInfo)()
         End Try
     End Function
 
@@ -887,18 +887,18 @@ Public Module SilaScreenLayoutMenuHelper
     ''' MainView. Its layout is pushed onto every expanded clone under relation index 0. The loop
     ''' runs over the master view's rows.
     ''' </summary>
-    Private Sub ApplyPatternLayoutToOpenClones(context As SilaScreenLayoutService.ScreenLayoutContext)
+    Private Sub ApplyPatternLayoutToOpenClones(context As VelratoScreenLayoutService.ScreenLayoutContext)
         Dim mainView = TryCast(context.View, GridView)
         If mainView Is Nothing OrElse mainView.SourceView IsNot Nothing Then Return
         Dim grid = mainView.GridControl
         Dim masterView = If(grid Is Nothing, Nothing, TryCast(grid.MainView, GridView))
         If masterView Is Nothing OrElse mainView Is masterView Then Return
         Try
-            Dim layoutBytes = SilaScreenLayoutService.CaptureCurrentLayout(mainView)
+            Dim layoutBytes = VelratoScreenLayoutService.CaptureCurrentLayout(mainView)
             For rowIndex = 0 To masterView.RowCount - 1
                 If Not masterView.GetMasterRowExpanded(rowIndex) Then Continue For
                 Dim detailView = TryCast(masterView.GetDetailView(rowIndex, 0), GridView)
-                If detailView IsNot Nothing AndAlso detailView IsNot mainView Then SilaScreenLayoutService.RestoreCapturedLayout(detailView, layoutBytes)
+                If detailView IsNot Nothing AndAlso detailView IsNot mainView Then VelratoScreenLayoutService.RestoreCapturedLayout(detailView, layoutBytes)
             Next
         Catch
         End Try
@@ -914,25 +914,25 @@ Public Module SilaScreenLayoutMenuHelper
         If tag.Command <> CommandSaveNew AndAlso tag.Command <> CommandUpdateCurrent AndAlso tag.Command <> CommandSaveDefault Then Return
         Dim masterView = TryCast(invokingView.SourceView, GridView)
         If masterView Is Nothing OrElse masterView Is invokingView Then Return
-        SilaScreenLayoutService.RestoreCapturedLayout(masterView, SilaScreenLayoutService.CaptureCurrentLayout(invokingView))
+        VelratoScreenLayoutService.RestoreCapturedLayout(masterView, VelratoScreenLayoutService.CaptureCurrentLayout(invokingView))
     End Sub
 
-    Private Sub LoadLayout(context As SilaScreenLayoutService.ScreenLayoutContext, layoutName As String)
+    Private Sub LoadLayout(context As VelratoScreenLayoutService.ScreenLayoutContext, layoutName As String)
         Dim selectedName = layoutName
         ' A blank name asks the user for one. Cancelling or entering blank does nothing.
         If String.IsNullOrWhiteSpace(selectedName) Then selectedName = AskLayoutName(context, "اسم التصميم المطلوب تحميله", CurrentLayoutName(context))
         If String.IsNullOrWhiteSpace(selectedName) Then Return
-        If Not SilaScreenLayoutService.RestoreLayout(context, selectedName.Trim()) Then
+        If Not VelratoScreenLayoutService.RestoreLayout(context, selectedName.Trim()) Then
             ShowInfo("لم يتم العثور على التصميم المحدد.")
             Return
         End If
         ApplyPatternLayoutToOpenClones(context)
     End Sub
 
-    Private Sub SaveDefaultLayout(context As SilaScreenLayoutService.ScreenLayoutContext)
+    Private Sub SaveDefaultLayout(context As VelratoScreenLayoutService.ScreenLayoutContext)
         Dim layoutName = CurrentLayoutName(context)
         If String.IsNullOrWhiteSpace(layoutName) Then layoutName = "الإفتراضي"
-        SilaScreenLayoutService.SaveLayout(context, layoutName, True)
+        VelratoScreenLayoutService.SaveLayout(context, layoutName, True)
         ForgetRestoreAttempt(context)
         ShowInfo("تم حفظ التصميم كافتراضي.")
     End Sub
@@ -941,50 +941,50 @@ Public Module SilaScreenLayoutMenuHelper
     ''' The original layout is restored and pushed to clones, then the stored default is removed.
     ''' The restore marker is cleared so a later reload can check for a default again.
     ''' </summary>
-    Private Sub ResetOriginalLayout(context As SilaScreenLayoutService.ScreenLayoutContext)
+    Private Sub ResetOriginalLayout(context As VelratoScreenLayoutService.ScreenLayoutContext)
         RestoreOriginalOnly(context)
         ApplyPatternLayoutToOpenClones(context)
-        SilaScreenLayoutService.DeleteDefaultLayout(context)
+        VelratoScreenLayoutService.DeleteDefaultLayout(context)
         ForgetRestoreAttempt(context)
         context.CurrentLayoutName = "الإفتراضي"
         ShowInfo("تمت استعادة التصميم الأصلي.")
     End Sub
 
-    Private Sub RestoreOriginalOnly(context As SilaScreenLayoutService.ScreenLayoutContext)
+    Private Sub RestoreOriginalOnly(context As VelratoScreenLayoutService.ScreenLayoutContext)
         Dim key = RuntimeHelpers.GetHashCode(context.View)
-        If OriginalLayouts.ContainsKey(key) Then SilaScreenLayoutService.RestoreCapturedLayout(context.View, OriginalLayouts(key))
+        If OriginalLayouts.ContainsKey(key) Then VelratoScreenLayoutService.RestoreCapturedLayout(context.View, OriginalLayouts(key))
     End Sub
 
-    Private Sub SaveNewLayout(context As SilaScreenLayoutService.ScreenLayoutContext)
+    Private Sub SaveNewLayout(context As VelratoScreenLayoutService.ScreenLayoutContext)
         Dim layoutName = AskLayoutName(context, "اسم التصميم الجديد", "الإفتراضي")
         If String.IsNullOrWhiteSpace(layoutName) Then Return
         Dim setAsDefault = False
         ' The user is asked about making it the default only when no active layout exists yet.
         ' Otherwise the new layout is saved as non-default.
-        If Not SilaScreenLayoutService.HasActiveLayouts(context) Then
+        If Not VelratoScreenLayoutService.HasActiveLayouts(context) Then
             setAsDefault = DevExpress.XtraEditors.XtraMessageBox.Show("هل تريد جعل هذا التصميم افتراضيًا؟", MenuTitle, System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question) = System.Windows.Forms.DialogResult.Yes
         End If
-        SilaScreenLayoutService.SaveLayout(context, layoutName.Trim(), setAsDefault)
+        VelratoScreenLayoutService.SaveLayout(context, layoutName.Trim(), setAsDefault)
         ForgetRestoreAttempt(context)
         ShowInfo("تم حفظ التصميم.")
     End Sub
 
-    Private Sub UpdateCurrentLayout(context As SilaScreenLayoutService.ScreenLayoutContext)
+    Private Sub UpdateCurrentLayout(context As VelratoScreenLayoutService.ScreenLayoutContext)
         Dim layoutName = CurrentLayoutName(context)
         If String.IsNullOrWhiteSpace(layoutName) Then layoutName = "الإفتراضي"
-        SilaScreenLayoutService.SaveLayout(context, layoutName, False)
+        VelratoScreenLayoutService.SaveLayout(context, layoutName, False)
         ForgetRestoreAttempt(context)
         ShowInfo("تم تحديث التصميم الحالي.")
     End Sub
 
-    Private Sub RenameCurrentLayout(context As SilaScreenLayoutService.ScreenLayoutContext)
+    Private Sub RenameCurrentLayout(context As VelratoScreenLayoutService.ScreenLayoutContext)
         Dim currentName = AskLayoutName(context, "اسم التصميم الحالي", CurrentLayoutName(context))
         If String.IsNullOrWhiteSpace(currentName) Then Return
         Dim newName = AskLayoutName(context, "الاسم الجديد", currentName)
         ' A blank name, or a name equal to the old one apart from case and surrounding spaces,
         ' does nothing.
         If String.IsNullOrWhiteSpace(newName) OrElse String.Equals(currentName.Trim(), newName.Trim(), StringComparison.OrdinalIgnoreCase) Then Return
-        If Not SilaScreenLayoutService.RenameLayout(context, currentName.Trim(), newName.Trim()) Then
+        If Not VelratoScreenLayoutService.RenameLayout(context, currentName.Trim(), newName.Trim()) Then
             ShowInfo("لم يتم العثور على التصميم المطلوب.")
             Return
         End If
@@ -992,10 +992,10 @@ Public Module SilaScreenLayoutMenuHelper
         ShowInfo("تم تعديل اسم التصميم.")
     End Sub
 
-    Private Sub DeleteCurrentLayout(context As SilaScreenLayoutService.ScreenLayoutContext)
+    Private Sub DeleteCurrentLayout(context As VelratoScreenLayoutService.ScreenLayoutContext)
         Dim layoutName = AskLayoutName(context, "اسم التصميم المطلوب حذفه", CurrentLayoutName(context))
         If String.IsNullOrWhiteSpace(layoutName) OrElse DevExpress.XtraEditors.XtraMessageBox.Show("هل تريد حذف هذا التصميم؟", MenuTitle, System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question) <> System.Windows.Forms.DialogResult.Yes Then Return
-        If Not SilaScreenLayoutService.DeleteLayout(context, layoutName.Trim()) Then
+        If Not VelratoScreenLayoutService.DeleteLayout(context, layoutName.Trim()) Then
             ShowInfo("لم يتم العثور على التصميم المطلوب.")
             Return
         End If
@@ -1010,7 +1010,7 @@ Public Module SilaScreenLayoutMenuHelper
     ''' <summary>
     ''' Cancel returns "", and every caller treats a blank result as cancel.
     ''' </summary>
-    Private Function AskLayoutName(context As SilaScreenLayoutService.ScreenLayoutContext,
+    Private Function AskLayoutName(context As VelratoScreenLayoutService.ScreenLayoutContext,
                                    prompt As String,
                                    defaultValue As String) As String
         Dim result = XtraInputBox.Show(prompt, MenuTitle, defaultValue)
@@ -1018,7 +1018,7 @@ Public Module SilaScreenLayoutMenuHelper
         Return Convert.ToString(result).Trim()
     End Function
 
-    Private Function CurrentLayoutName(context As SilaScreenLayoutService.ScreenLayoutContext) As String
+    Private Function CurrentLayoutName(context As VelratoScreenLayoutService.ScreenLayoutContext) As String
         If context Is Nothing OrElse String.IsNullOrWhiteSpace(context.CurrentLayoutName) Then Return "الإفتراضي"
         Return context.CurrentLayoutName
     End Function
@@ -1074,7 +1074,7 @@ Public Module SilaScreenLayoutMenuHelper
     ''' </summary>
     Private Class LayoutCommandTag
         Public Property Command As String
-        Public Property Context As SilaScreenLayoutService.ScreenLayoutContext
+        Public Property Context As VelratoScreenLayoutService.ScreenLayoutContext
         Public Property LayoutName As String
         Public Property InvokingView As Object
     End Class
@@ -1084,12 +1084,12 @@ Public Module SilaScreenLayoutMenuHelper
     ''' tries again. The attempt is recorded only after the await returns without throwing, so a
     ''' failed restore is also retried.
     ''' </summary>
-    Private Async Sub TryRestoreDefaultOnce(context As SilaScreenLayoutService.ScreenLayoutContext)
+    Private Async Sub TryRestoreDefaultOnce(context As VelratoScreenLayoutService.ScreenLayoutContext)
         If context Is Nothing OrElse Not HasLayoutColumns(context.View) Then Return
         Dim runtimeKey = CreateRuntimeRestoreKey(context)
         If String.IsNullOrWhiteSpace(runtimeKey) OrElse DefaultRestoreAttemptedContextKeys.Contains(runtimeKey) Then Return
         Try
-            Dim didRestore = Await SilaScreenLayoutService.RestoreAutomaticDefaultAsync(context)
+            Dim didRestore = Await VelratoScreenLayoutService.RestoreAutomaticDefaultAsync(context)
             DefaultRestoreAttemptedContextKeys.Add(runtimeKey)
             If didRestore Then RestoredDefaultContextKeys.Add(runtimeKey)
         Catch
@@ -1100,11 +1100,11 @@ Public Module SilaScreenLayoutMenuHelper
     ''' Async Sub, so errors are caught here. An unhandled error would otherwise surface on the UI
     ''' thread.
     ''' </summary>
-    Private Async Sub ReapplyAfterRebind(context As SilaScreenLayoutService.ScreenLayoutContext)
+    Private Async Sub ReapplyAfterRebind(context As VelratoScreenLayoutService.ScreenLayoutContext)
         If context Is Nothing OrElse context.View Is Nothing OrElse Not HasLayoutColumns(context.View) Then Return
         Try
-            SilaScreenLayoutService.RefreshContextDocumentType(context)
-            Dim fingerprint = SilaScreenLayoutService.ColumnsFingerprint(context.View)
+            VelratoScreenLayoutService.RefreshContextDocumentType(context)
+            Dim fingerprint = VelratoScreenLayoutService.ColumnsFingerprint(context.View)
             ' Skip the restore when the default was already checked for this document type and the
             ' columns are unchanged. Any change to the document type or to the column set forces a
             ' new restore.
@@ -1112,10 +1112,10 @@ Public Module SilaScreenLayoutMenuHelper
                context.DefaultCheckedDocumentType = context.DocumentType AndAlso
                String.Equals(context.AppliedColumnsFingerprint, fingerprint, StringComparison.Ordinal) Then Return
             Dim runtimeKey = CreateRuntimeRestoreKey(context)
-            Dim didRestore = Await SilaScreenLayoutService.RestoreAutomaticDefaultAsync(context)
+            Dim didRestore = Await VelratoScreenLayoutService.RestoreAutomaticDefaultAsync(context)
             ' The fingerprint is taken again after the restore, because restoring a layout can
             ' change the columns it covers.
-            context.AppliedColumnsFingerprint = SilaScreenLayoutService.ColumnsFingerprint(context.View)
+            context.AppliedColumnsFingerprint = VelratoScreenLayoutService.ColumnsFingerprint(context.View)
             If Not String.IsNullOrWhiteSpace(runtimeKey) Then
                 DefaultRestoreAttemptedContextKeys.Add(runtimeKey)
                 If didRestore Then RestoredDefaultContextKeys.Add(runtimeKey)

@@ -124,7 +124,7 @@ Public NotInheritable Class SilaSecretAccount
                 outcome.Total += 1
                 ' Documents are changed one at a time. A failure is counted and the loop goes on,
                 ' and Note keeps only the first failure message.
-                Dim result = SilaDocumentClassificationChange.Execute(connectionString, actor, clearance, New SilaDocumentClassificationIdentity(tag, Pair(0), Pair(1)), level, computerName)
+                Dim result = SilaDocumentClassificationChange.Execute(connectionString, actor, clearance, New VelratoDocumentClassificationIdentity(tag, Pair(0), Pair(1)), level, computerName)
                 If result.Ok Then
                     outcome.Raised += 1
                 Else
@@ -188,7 +188,7 @@ Public NotInheritable Class SilaSecretAccount
         Public Loaded As SilaDocumentClassificationLevel
         Public ExistedAtLoad As Boolean
         Public Chosen As SilaDocumentClassificationLevel?
-        Public Editor As SilaDocumentClassificationEditor
+        Public Editor As VelratoDocumentClassificationEditor
         Public TreeIdBox As Control
     End Class
 
@@ -197,7 +197,7 @@ Public NotInheritable Class SilaSecretAccount
     ''' </summary>
     Private Shared ReadOnly Cards As New System.Runtime.CompilerServices.ConditionalWeakTable(Of Form, CardState)
 
-    Public Shared Sub Attach(owner As Form, editor As SilaDocumentClassificationEditor, treeIdBox As Control)
+    Public Shared Sub Attach(owner As Form, editor As VelratoDocumentClassificationEditor, treeIdBox As Control)
         Dim ow = owner
         Dim ed = editor
         Dim tb = treeIdBox

@@ -18,9 +18,9 @@ Public Class SilaSemanticDecision
     <JsonProperty("confidence")> Public Property Confidence As Decimal? = Nothing
 
     <JsonProperty("entities")> Public Property Entities As SilaDecisionEntities = New SilaDecisionEntities()
-    <JsonProperty("date_range")> Public Property DateRange As SilaPlanDateRange = New SilaPlanDateRange()
+    <JsonProperty("date_range")> Public Property DateRange As VelratoPlanDateRange = New VelratoPlanDateRange()
     <JsonProperty("group_by")> Public Property GroupBy As List(Of String) = New List(Of String)()
-    <JsonProperty("sort")> Public Property Sort As List(Of SilaPlanSort) = New List(Of SilaPlanSort)()
+    <JsonProperty("sort")> Public Property Sort As List(Of VelratoPlanSort) = New List(Of VelratoPlanSort)()
     <JsonProperty("limit")> Public Property Limit As Integer? = Nothing
 End Class
 

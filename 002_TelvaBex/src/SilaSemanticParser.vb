@@ -44,13 +44,13 @@ Public NotInheritable Class SilaSemanticParser
         If String.IsNullOrWhiteSpace(plan.UserText) Then plan.UserText = If(If(context Is Nothing, "", context.UserText), "")
         If String.IsNullOrWhiteSpace(plan.IntentType) Then plan.IntentType = "query"
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
-        If plan.DateRange Is Nothing Then plan.DateRange = New SilaPlanDateRange()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
+        If plan.DateRange Is Nothing Then plan.DateRange = New VelratoPlanDateRange()
         If plan.RequestedFields Is Nothing Then plan.RequestedFields = New List(Of String)()
         If plan.GroupBy Is Nothing Then plan.GroupBy = New List(Of String)()
-        If plan.Sort Is Nothing Then plan.Sort = New List(Of SilaPlanSort)()
+        If plan.Sort Is Nothing Then plan.Sort = New List(Of VelratoPlanSort)()
         If plan.NeedsResolution Is Nothing Then plan.NeedsResolution = New List(Of String)()
-        If plan.Ambiguities Is Nothing Then plan.Ambiguities = New List(Of SilaPlanAmbiguity)()
+        If plan.Ambiguities Is Nothing Then plan.Ambiguities = New List(Of VelratoPlanAmbiguity)()
         Return plan
     End Function
 
@@ -236,9 +236,9 @@ Public NotInheritable Class SilaSemanticParser
         End If
 
         If plan.Entities Is Nothing Then plan.Entities = New SilaPlanEntities()
-        If plan.Entities.Account Is Nothing Then plan.Entities.Account = New SilaEntityRef("account")
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
-        If plan.DateRange Is Nothing Then plan.DateRange = New SilaPlanDateRange()
+        If plan.Entities.Account Is Nothing Then plan.Entities.Account = New VelratoEntityRef("account")
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
+        If plan.DateRange Is Nothing Then plan.DateRange = New VelratoPlanDateRange()
 
         If plan.Entities.Account.HasUserValue Then
             Dim rawAccountText As String = FirstStatementEntityValue(plan.Entities.Account)
@@ -259,16 +259,16 @@ Public NotInheritable Class SilaSemanticParser
         End If
 
         ' A null result from the resolver keeps the existing range.
-        Dim resolvedDateRange As SilaPlanDateRange = SilaDateRangeResolver.Resolve(userText, plan.DateRange, logContext)
+        Dim resolvedDateRange As VelratoPlanDateRange = SilaDateRangeResolver.Resolve(userText, plan.DateRange, logContext)
         If resolvedDateRange IsNot Nothing Then plan.DateRange = resolvedDateRange
 
-        Dim currencyFilter As SilaPlanFilter = Nothing
+        Dim currencyFilter As VelratoPlanFilter = Nothing
         If TryDetectStatementCurrencyFilter(userText, currencyFilter) Then
             EnsureFallbackFilter(plan, currencyFilter)
         End If
     End Sub
 
-    Public Shared Function TryDetectStatementCurrencyFilter(userText As String, ByRef filterItem As SilaPlanFilter) As Boolean
+    Public Shared Function TryDetectStatementCurrencyFilter(userText As String, ByRef filterItem As VelratoPlanFilter) As Boolean
         filterItem = Nothing
         Dim text As String = SilaCanonicalTerms.NormalizeDigitsToWestern(If(userText, ""))
         If text = "" Then Return False
@@ -284,7 +284,7 @@ Public NotInheritable Class SilaSemanticParser
         For Each pattern As String In idPatterns
             Dim idMatch As Match = Regex.Match(text, pattern, RegexOptions.IgnoreCase)
             If idMatch.Success Then
-                filterItem = New SilaPlanFilter() With {
+                filterItem = New VelratoPlanFilter() With {
                     .Field = "currency_id",
                     .Operator = "=",
                     .Value = idMatch.Groups(1).Value
@@ -311,7 +311,7 @@ Public NotInheritable Class SilaSemanticParser
         Next
 
         If bestCurrencyId > 0 Then
-            filterItem = New SilaPlanFilter() With {
+            filterItem = New VelratoPlanFilter() With {
                 .Field = "currency_id",
                 .Operator = "=",
                 .Value = bestCurrencyId.ToString(CultureInfo.InvariantCulture)
@@ -326,7 +326,7 @@ Public NotInheritable Class SilaSemanticParser
 
     Private Shared Function TryDetectCurrencyAlias(normalizedText As String,
                                                    currencyRows As List(Of KeyValuePair(Of Long, String)),
-                                                   ByRef filterItem As SilaPlanFilter) As Boolean
+                                                   ByRef filterItem As VelratoPlanFilter) As Boolean
         filterItem = Nothing
         If String.IsNullOrWhiteSpace(normalizedText) OrElse currencyRows Is Nothing Then Return False
 
@@ -342,7 +342,7 @@ Public NotInheritable Class SilaSemanticParser
                     ' Rows match when their name contains the alias key. Plural forms in the text
                     ' still map to the singular key before this comparison.
                     If SilaCanonicalTerms.NormalizeArabic(currencyEntry.Value).Trim().ToLowerInvariant().Contains(SilaCanonicalTerms.NormalizeArabic(aliasEntry.Key).ToLowerInvariant()) Then
-                        filterItem = New SilaPlanFilter() With {
+                        filterItem = New VelratoPlanFilter() With {
                             .Field = "currency_id",
                             .Operator = "=",
                             .Value = currencyEntry.Key.ToString(CultureInfo.InvariantCulture)
@@ -356,11 +356,11 @@ Public NotInheritable Class SilaSemanticParser
         Return False
     End Function
 
-    Private Shared Function EnsureFallbackFilter(plan As SilaQueryPlan, filterItem As SilaPlanFilter) As Boolean
+    Private Shared Function EnsureFallbackFilter(plan As SilaQueryPlan, filterItem As VelratoPlanFilter) As Boolean
         If plan Is Nothing OrElse filterItem Is Nothing Then Return False
-        If plan.Filters Is Nothing Then plan.Filters = New List(Of SilaPlanFilter)()
+        If plan.Filters Is Nothing Then plan.Filters = New List(Of VelratoPlanFilter)()
 
-        For Each existing As SilaPlanFilter In plan.Filters
+        For Each existing As VelratoPlanFilter In plan.Filters
             If existing Is Nothing Then Continue For
             ' A null operator counts as "=", so the same currency filter is never added twice.
             If String.Equals(If(existing.Field, ""), If(filterItem.Field, ""), StringComparison.OrdinalIgnoreCase) AndAlso
@@ -374,7 +374,7 @@ Public NotInheritable Class SilaSemanticParser
         Return True
     End Function
 
-    Private Shared Function FirstStatementEntityValue(entityRef As SilaEntityRef) As String
+    Private Shared Function FirstStatementEntityValue(entityRef As VelratoEntityRef) As String
         If entityRef Is Nothing Then Return ""
         If Not String.IsNullOrWhiteSpace(entityRef.Text) Then Return entityRef.Text.Trim()
         If Not String.IsNullOrWhiteSpace(entityRef.Name) Then Return entityRef.Name.Trim()

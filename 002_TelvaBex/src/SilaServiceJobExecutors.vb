@@ -21,7 +21,7 @@ Public NotInheritable Class SilaServiceJobExecutors
     End Sub
 
     ''' <summary>The single dispatch entry: one claimed job in, one outcome out.</summary>
-    Public Shared Function Execute(job As SilaServiceJob, connectionString As String) As SilaServiceJobOutcome
+    Public Shared Function Execute(job As VelratoServiceJob, connectionString As String) As SilaServiceJobOutcome
         ' A null job or blank kind returns a failed outcome rather than throwing into the
         ' worker.
         If job Is Nothing OrElse String.IsNullOrEmpty(job.Kind) Then

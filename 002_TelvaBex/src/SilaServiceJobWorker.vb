@@ -194,7 +194,7 @@ Public NotInheritable Class SilaServiceJobWorker
     ''' Runs one claimed job on a background task while the job lease and the worker
     ''' heartbeat are renewed every minute.
     ''' </summary>
-    Private Shared Function ExecuteWithRenewal(connection As String, job As SilaServiceJob, token As CancellationToken, lease As Guid) As SilaServiceJobOutcome
+    Private Shared Function ExecuteWithRenewal(connection As String, job As VelratoServiceJob, token As CancellationToken, lease As Guid) As SilaServiceJobOutcome
         ' The job runs on its own task so this thread stays free to renew leases.
         Dim work = Task.Run(Function() SilaServiceJobExecutors.Execute(job, connection))
         ' Renewing every 60 seconds keeps the 2-minute job lease from expiring during long

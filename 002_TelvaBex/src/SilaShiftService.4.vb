@@ -132,7 +132,7 @@ OPTION (MAXRECURSION 32767)"
 
     Private Sub BranchCloseNumbering(accountRows As DataTable, ByRef journalSheetId As Long, ByRef carriedNumbers As IDictionary(Of String, String))
         Try
-            Dim br As SilaBranchServerRow = SilaBranchMode.Row
+            Dim br As VelratoBranchServerRow = SilaBranchMode.Row
             If br Is Nothing OrElse br.BranchID <= 0 Then Return
             Using conn As New SqlClient.SqlConnection(OBJ.SQLconn.ConnectionString)
                 conn.Open()
@@ -162,13 +162,13 @@ OPTION (MAXRECURSION 32767)"
                 If sheetId <= 0 Then Return
 
                 Dim seededNumbers As New Dictionary(Of String, String)(StringComparer.Ordinal)
-                If SilaBranchNumbering.BranchIdOf(conn) > 0 OrElse SilaDocumentNumbering.ReadSettings(conn, Nothing, sheetId).Enabled Then
+                If SilaBranchNumbering.BranchIdOf(conn) > 0 OrElse VelratoDocumentNumbering.ReadSettings(conn, Nothing, sheetId).Enabled Then
                     For Each dr As DataRow In accountRows.Rows
                         Dim settlementTreeID As Long = If(dr.Table.Columns.Contains("SettlementTreeID"), CLng(OBJ.ToDec(dr("SettlementTreeID"))), 0L)
                         ' Numbers are reserved only for rows with a nonzero actual amount and a
                         ' settlement account, or a nonzero difference.
                         If Not ((OBJ.ToDec(dr("ActualAmount")) <> 0 AndAlso settlementTreeID <> 0) OrElse OBJ.ToDec(dr("DifferenceAmount")) <> 0) Then Continue For
-                        Dim docNo As String = SilaDocumentNumbering.TryAllocate(conn, Nothing, sheetId, Date.Today)
+                        Dim docNo As String = VelratoDocumentNumbering.TryAllocate(conn, Nothing, sheetId, Date.Today)
                         ' Allocation stops at the first failure. Rows after it get no carried
                         ' number, while numbers already reserved are kept.
                         If String.IsNullOrWhiteSpace(docNo) Then Exit For

@@ -31,10 +31,10 @@ Public NotInheritable Class SilaSlabBarcodeService
     ''' The caller supplies the exact final pack value in record.Pack; the
     ''' pack text is stored as given.
     ''' </summary>
-    Public Shared Function Save(record As SilaSlabBarcodeRecord, itemName As String) As SilaSlabSaveResult
+    Public Shared Function Save(record As VelratoSlabBarcodeRecord, itemName As String) As VelratoSlabSaveResult
         ' Outcome starts as Failed, so an early return that sets no specific outcome still
         ' reports failure.
-        Dim result As New SilaSlabSaveResult
+        Dim result As New VelratoSlabSaveResult
         result.Outcome = SilaSlabSaveOutcome.Failed
         result.HistoryTexts = New List(Of String)()
         If record Is Nothing Then
@@ -180,8 +180,8 @@ Public NotInheritable Class SilaSlabBarcodeService
     ''' used as a barcode or a pack. If the pack parameter is empty a fresh
     ''' parent pack is generated.
     ''' </summary>
-    Public Shared Function AddSlabs(itemId As Long, unitId As Long, pack As String, lengthMeters As Decimal, widthMeters As Decimal, thicknessMeters As Decimal, count As Integer, itemName As String) As SilaSlabAddResult
-        Dim result As New SilaSlabAddResult
+    Public Shared Function AddSlabs(itemId As Long, unitId As Long, pack As String, lengthMeters As Decimal, widthMeters As Decimal, thicknessMeters As Decimal, count As Integer, itemName As String) As VelratoSlabAddResult
+        Dim result As New VelratoSlabAddResult
         result.Pack = (If(pack, String.Empty)).Trim()
         result.InsertedIds = New List(Of Long)()
         If itemId <= 0 Then
@@ -322,8 +322,8 @@ Public NotInheritable Class SilaSlabBarcodeService
     ''' Sold/referenced rows are skipped and reported instead of deleted.
     ''' Dissolves singleton sub-packs and refreshes the item's default barcode.
     ''' </summary>
-    Public Shared Function DeleteSlabs(itemId As Long, barcodeIds As IList(Of Long), itemName As String) As SilaSlabDeleteResult
-        Dim result As New SilaSlabDeleteResult
+    Public Shared Function DeleteSlabs(itemId As Long, barcodeIds As IList(Of Long), itemName As String) As VelratoSlabDeleteResult
+        Dim result As New VelratoSlabDeleteResult
         result.DeletedIds = New List(Of Long)()
         result.SkippedSoldIds = New List(Of Long)()
         result.SkippedReferencedIds = New List(Of Long)()
@@ -475,11 +475,11 @@ Public NotInheritable Class SilaSlabBarcodeService
     End Function
 
     ''' <summary>Delete every deletable slab of one pack.</summary>
-    Public Shared Function DeletePack(itemId As Long, pack As String, itemName As String) As SilaSlabDeleteResult
+    Public Shared Function DeletePack(itemId As Long, pack As String, itemName As String) As VelratoSlabDeleteResult
         Dim packText As String = (If(pack, String.Empty)).Trim()
         ' Returns non-null lists, so callers can read the counts without a Nothing check.
         If packText.Length = 0 Then
-            Return New SilaSlabDeleteResult With {.DeletedIds = New List(Of Long)(), .SkippedSoldIds = New List(Of Long)(), .SkippedReferencedIds = New List(Of Long)(), .ErrorText = "اختر الحزمة أولًا."}
+            Return New VelratoSlabDeleteResult With {.DeletedIds = New List(Of Long)(), .SkippedSoldIds = New List(Of Long)(), .SkippedReferencedIds = New List(Of Long)(), .ErrorText = "اختر الحزمة أولًا."}
         End If
         ' PackSlabIds reads on its own connection. DeleteSlabs then re-reads each id and
         ' applies the sold and invoice guards itself.
@@ -539,7 +539,7 @@ Public NotInheritable Class SilaSlabBarcodeService
     ''' Loads the item header and the slab lines of one item for SilaSlabAreaLogic.Build. Only
     ''' rows with a pack are included, ordered by BarcodeID.
     ''' </summary>
-    Public Shared Function LoadItemStatement(itemId As Long) As SilaSlabItemStatement
+    Public Shared Function LoadItemStatement(itemId As Long) As VelratoSlabItemStatement
         Dim itemCode As String = String.Empty
         Dim itemName As String = String.Empty
         Dim rows As New List(Of SilaSlabStatementRow)()

@@ -117,7 +117,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         Return True
     End Function
 
-    Public Shared Function TryBuildProposal(chatId As Long, originalText As String, normalizedText As String, logContext As SilaAiLogContext, ByRef proposal As SilaAccountingAdvisorProposal) As Boolean
+    Public Shared Function TryBuildProposal(chatId As Long, originalText As String, normalizedText As String, logContext As SilaAiLogContext, ByRef proposal As VelratoAccountingAdvisorProposal) As Boolean
         proposal = Nothing
         Dim text = If(normalizedText, "")
         If text = "" Then Return False
@@ -143,7 +143,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         Return False
     End Function
 
-    Private Shared Function BuildBadDebtWriteOffProposal(chatId As Long, originalText As String, normalizedText As String, logContext As SilaAiLogContext) As SilaAccountingAdvisorProposal
+    Private Shared Function BuildBadDebtWriteOffProposal(chatId As Long, originalText As String, normalizedText As String, logContext As SilaAiLogContext) As VelratoAccountingAdvisorProposal
         Dim threshold As Decimal = 0D
         Dim hasThreshold = TryExtractThreshold(normalizedText, threshold)
         ' The allowance method is chosen when any of these words appears. Otherwise the direct
@@ -218,7 +218,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
     ''' This builds one compound entry: a single debit for the total, and one credit per customer
     ''' account for its balance.
     ''' </summary>
-    Private Shared Function BuildResolvedBadDebtProposal(chatId As Long, originalText As String, candidates As List(Of SilaSmartJournalAccountCandidate), useAllowance As Boolean, unresolved As List(Of String), logContext As SilaAiLogContext) As SilaAccountingAdvisorProposal
+    Private Shared Function BuildResolvedBadDebtProposal(chatId As Long, originalText As String, candidates As List(Of SilaSmartJournalAccountCandidate), useAllowance As Boolean, unresolved As List(Of String), logContext As SilaAiLogContext) As VelratoAccountingAdvisorProposal
         Dim draft As New SilaJournalEntryDraft() With {
             .ChatId = chatId,
             .OriginalText = originalText,
@@ -268,7 +268,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
             {"total", totalAmount}
         })
 
-        Return New SilaAccountingAdvisorProposal() With {
+        Return New VelratoAccountingAdvisorProposal() With {
             .TemplateKey = "bad_debt_write_off",
             .TemplateTitle = "قيد إعدام ديون",
             .AdviceText = advice.ToString().Trim(),
@@ -277,7 +277,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         }
     End Function
 
-    Private Shared Function BuildAccountChoiceProposal(chatId As Long, originalText As String, useAllowance As Boolean, requestedName As String, matches As List(Of SilaSmartJournalAccountCandidate), logContext As SilaAiLogContext) As SilaAccountingAdvisorProposal
+    Private Shared Function BuildAccountChoiceProposal(chatId As Long, originalText As String, useAllowance As Boolean, requestedName As String, matches As List(Of SilaSmartJournalAccountCandidate), logContext As SilaAiLogContext) As VelratoAccountingAdvisorProposal
         For Each candidate In matches
             If candidate IsNot Nothing Then candidate.Balance = LoadAccountBalance(candidate.TreeId, logContext)
         Next
@@ -294,7 +294,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         Dim pending = SaveBadDebtSession(chatId, originalText, draft, options)
         Dim markup = BuildBadDebtAccountPicker(pending.SessionId, options, logContext)
         Dim text = "وجدت أكثر من حساب مشابه لـ «" & requestedName & "»." & vbCrLf & "اختر الحساب الذي تريد إعدام رصيده:"
-        Return New SilaAccountingAdvisorProposal() With {
+        Return New VelratoAccountingAdvisorProposal() With {
             .TemplateKey = "bad_debt_account_choice",
             .TemplateTitle = "اختيار حساب لإعدام الدين",
             .AdviceText = text,
@@ -337,8 +337,8 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         Return SilaProcessResult.CreateNeedUserPick("اختر الحساب الذي تريد إعدام رصيده:", markup, pending)
     End Function
 
-    Private Shared Function BuildBadDebtAccountOptions(matches As IEnumerable(Of SilaSmartJournalAccountCandidate)) As List(Of SilaSuggestionOption)
-        Dim options As New List(Of SilaSuggestionOption)()
+    Private Shared Function BuildBadDebtAccountOptions(matches As IEnumerable(Of SilaSmartJournalAccountCandidate)) As List(Of VelratoSuggestionOption)
+        Dim options As New List(Of VelratoSuggestionOption)()
         If matches Is Nothing Then Return options
 
         For Each candidate In matches
@@ -347,7 +347,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
             Dim label = (candidate.TreeNum & "").Trim()
             If label <> "" Then label &= " | "
             label &= balanceText
-            options.Add(New SilaSuggestionOption() With {
+            options.Add(New VelratoSuggestionOption() With {
                 .EntityType = PendingBadDebtAccount,
                 .EntityId = candidate.TreeId,
                 .Label = candidate.TreeName,
@@ -362,7 +362,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         Return options
     End Function
 
-    Private Shared Function BuildBadDebtAccountPicker(sessionId As String, options As IEnumerable(Of SilaSuggestionOption), logContext As SilaAiLogContext) As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup
+    Private Shared Function BuildBadDebtAccountPicker(sessionId As String, options As IEnumerable(Of VelratoSuggestionOption), logContext As SilaAiLogContext) As Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup
         Dim rows As New List(Of Telegram.Bot.Types.ReplyMarkups.InlineKeyboardButton())()
         If options IsNot Nothing Then
             For Each optionItem In options
@@ -383,7 +383,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         Return New Telegram.Bot.Types.ReplyMarkups.InlineKeyboardMarkup(rows)
     End Function
 
-    Private Shared Function SaveBadDebtSession(chatId As Long, originalText As String, draft As SilaSmartJournalBadDebtDraft, options As List(Of SilaSuggestionOption)) As SilaPendingPlanSession
+    Private Shared Function SaveBadDebtSession(chatId As Long, originalText As String, draft As SilaSmartJournalBadDebtDraft, options As List(Of VelratoSuggestionOption)) As SilaPendingPlanSession
         ' The first 12 hex characters of a GUID keep the callback data short.
         Dim sessionId = Guid.NewGuid().ToString("N").Substring(0, 12)
         Dim pending As New SilaPendingPlanSession() With {
@@ -398,7 +398,7 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
             .PendingPlanJson = JsonConvert.SerializeObject(draft),
             .CreatedAt = DateTime.Now,
             .ExpiresAt = DateTime.Now.AddMinutes(15),
-            .Options = If(options, New List(Of SilaSuggestionOption)())
+            .Options = If(options, New List(Of VelratoSuggestionOption)())
         }
         SilaAiSessionStore.SavePendingPlan(pending)
         Return pending
@@ -730,8 +730,8 @@ Friend NotInheritable Class SilaSmartJournalScenarioService
         line.AccountText = account.TreeName
     End Sub
 
-    Private Shared Function AdviceOnly(chatId As Long, originalText As String, message As String) As SilaAccountingAdvisorProposal
-        Return New SilaAccountingAdvisorProposal() With {
+    Private Shared Function AdviceOnly(chatId As Long, originalText As String, message As String) As VelratoAccountingAdvisorProposal
+        Return New VelratoAccountingAdvisorProposal() With {
             .TemplateKey = "smart_journal_advice",
             .TemplateTitle = "مساعد القيود الذكي",
             .AdviceText = NormalizeSpaces(message),

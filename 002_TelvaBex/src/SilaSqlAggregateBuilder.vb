@@ -706,7 +706,7 @@ Public NotInheritable Class SilaSqlAggregateBuilder
 
     End Sub
 
-    Private Shared Function BuildAccountNumericCondition(columnExpression As String, filterItem As SilaPlanFilter) As String
+    Private Shared Function BuildAccountNumericCondition(columnExpression As String, filterItem As VelratoPlanFilter) As String
         If String.IsNullOrWhiteSpace(columnExpression) OrElse filterItem Is Nothing Then Return ""
         Dim operatorText As String = NormalizeComparisonOperator(filterItem.Operator)
         If operatorText = "" Then operatorText = "="
@@ -722,7 +722,7 @@ Public NotInheritable Class SilaSqlAggregateBuilder
         Return columnExpression & " = " & numericValue.ToString(CultureInfo.InvariantCulture)
     End Function
 
-    Private Shared Function BuildAccountTextCondition(columnExpression As String, filterItem As SilaPlanFilter) As String
+    Private Shared Function BuildAccountTextCondition(columnExpression As String, filterItem As VelratoPlanFilter) As String
         If String.IsNullOrWhiteSpace(columnExpression) OrElse filterItem Is Nothing Then Return ""
         Dim operatorText As String = NormalizeComparisonOperator(filterItem.Operator)
         If operatorText = "" Then operatorText = "="
@@ -773,7 +773,7 @@ Public NotInheritable Class SilaSqlAggregateBuilder
         End Try
     End Function
 
-    Private Shared Sub AppendNumericSummaryFilter(conditions As IList(Of String), columnExpression As String, filterItem As SilaPlanFilter)
+    Private Shared Sub AppendNumericSummaryFilter(conditions As IList(Of String), columnExpression As String, filterItem As VelratoPlanFilter)
         If conditions Is Nothing OrElse filterItem Is Nothing OrElse String.IsNullOrWhiteSpace(columnExpression) Then Return
         Dim operatorText As String = NormalizeComparisonOperator(filterItem.Operator)
         ' An unknown operator drops the filter. The value is not compared.
@@ -794,7 +794,7 @@ Public NotInheritable Class SilaSqlAggregateBuilder
         End If
     End Sub
 
-    Private Shared Sub AppendTextSummaryFilter(conditions As IList(Of String), columnExpression As String, filterItem As SilaPlanFilter)
+    Private Shared Sub AppendTextSummaryFilter(conditions As IList(Of String), columnExpression As String, filterItem As VelratoPlanFilter)
         If conditions Is Nothing OrElse filterItem Is Nothing OrElse String.IsNullOrWhiteSpace(columnExpression) Then Return
         Dim operatorText As String = NormalizeComparisonOperator(filterItem.Operator)
         ' Text filters accept only = and <>. Range operators are ignored.

@@ -164,7 +164,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
             AppendInventoryMovementAccountCondition(conditions, plan, headerAlias)
         End If
 
-        For Each filterItem In If(plan Is Nothing OrElse plan.Filters Is Nothing, Enumerable.Empty(Of SilaPlanFilter)(), plan.Filters)
+        For Each filterItem In If(plan Is Nothing OrElse plan.Filters Is Nothing, Enumerable.Empty(Of VelratoPlanFilter)(), plan.Filters)
             If filterItem Is Nothing Then Continue For
             Select Case (If(filterItem.Field, "")).Trim().ToLowerInvariant()
                 Case "item_category" : AppendCategoryScopeTextFilter(conditions, itemAlias, filterItem)
@@ -230,7 +230,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
         Dim treeCostIdDecimal As Decimal = 0D
         If treeCostIdValue <> "" AndAlso Decimal.TryParse(treeCostIdValue, NumberStyles.Any, CultureInfo.InvariantCulture, treeCostIdDecimal) Then conditions.Add(lineAlias & ".TreeCostID = " & Decimal.Truncate(treeCostIdDecimal).ToString(CultureInfo.InvariantCulture))
 
-        For Each filterItem In If(plan Is Nothing OrElse plan.Filters Is Nothing, Enumerable.Empty(Of SilaPlanFilter)(), plan.Filters)
+        For Each filterItem In If(plan Is Nothing OrElse plan.Filters Is Nothing, Enumerable.Empty(Of VelratoPlanFilter)(), plan.Filters)
             If filterItem Is Nothing Then Continue For
             Select Case (If(filterItem.Field, "")).Trim().ToLowerInvariant()
                 Case "item_category" : AppendCategoryScopeTextFilter(conditions, itemAlias, filterItem)
@@ -744,7 +744,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
     ''' bounds are cast to date, so the range is inclusive by calendar day and the column's time
     ''' part is ignored. SQL Server interprets the bound text.
     ''' </summary>
-    Private Shared Sub AppendDateRange(conditions As List(Of String), dateExpression As String, range As SilaPlanDateRange)
+    Private Shared Sub AppendDateRange(conditions As List(Of String), dateExpression As String, range As VelratoPlanDateRange)
         If conditions Is Nothing OrElse range Is Nothing OrElse String.IsNullOrWhiteSpace(range.From) OrElse String.IsNullOrWhiteSpace(range.To) Then Exit Sub
         conditions.Add("CAST(" & dateExpression & " AS date) BETWEEN CAST(N'" & range.From.Trim().Replace("'", "''") & "' AS date) AND CAST(N'" & range.To.Trim().Replace("'", "''") & "' AS date)")
     End Sub
@@ -771,7 +771,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
     ''' otherwise nothing is added. Numbers are written in invariant culture, so the decimal
     ''' separator is always a point.
     ''' </summary>
-    Private Shared Sub AppendNumericFilter(conditions As List(Of String), columnExpression As String, filterItem As SilaPlanFilter)
+    Private Shared Sub AppendNumericFilter(conditions As List(Of String), columnExpression As String, filterItem As VelratoPlanFilter)
         If conditions Is Nothing OrElse filterItem Is Nothing OrElse String.IsNullOrWhiteSpace(columnExpression) Then Exit Sub
         Dim safeOperator = NormalizeComparisonOperator(filterItem.Operator)
         If safeOperator = "" Then Exit Sub
@@ -789,7 +789,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
     ''' Only equality and the text-match operators are honoured. Numeric operators or an empty value
     ''' add nothing.
     ''' </summary>
-    Private Shared Sub AppendTextFilter(conditions As List(Of String), columnExpression As String, filterItem As SilaPlanFilter)
+    Private Shared Sub AppendTextFilter(conditions As List(Of String), columnExpression As String, filterItem As VelratoPlanFilter)
         If conditions Is Nothing OrElse filterItem Is Nothing OrElse String.IsNullOrWhiteSpace(columnExpression) Then Exit Sub
         Dim safeOperator = NormalizeComparisonOperator(filterItem.Operator)
         If safeOperator <> "=" AndAlso safeOperator <> "<>" AndAlso safeOperator <> "contains" AndAlso safeOperator <> "not_contains" AndAlso safeOperator <> "starts_with" AndAlso safeOperator <> "ends_with" Then Exit Sub
@@ -826,7 +826,7 @@ Public NotInheritable Class SilaSqlFilterBuilder
     ''' operators wrap the whole EXISTS in NOT. Numeric operators, or a missing operator, add
     ''' nothing.
     ''' </summary>
-    Public Shared Sub AppendCategoryScopeTextFilter(conditions As List(Of String), itemAlias As String, filterItem As SilaPlanFilter)
+    Public Shared Sub AppendCategoryScopeTextFilter(conditions As List(Of String), itemAlias As String, filterItem As VelratoPlanFilter)
         If conditions Is Nothing OrElse filterItem Is Nothing Then Exit Sub
         Dim safeAlias = (If(itemAlias, "")).Trim()
         ' The alias is spliced into SQL unquoted, so anything that is not a plain identifier drops

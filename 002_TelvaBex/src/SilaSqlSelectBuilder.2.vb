@@ -214,13 +214,13 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
         End If
     End Sub
 
-    Private Shared Sub AppendLikeCondition(conditions As List(Of String), sqlExpression As String, filterItem As SilaPlanFilter)
+    Private Shared Sub AppendLikeCondition(conditions As List(Of String), sqlExpression As String, filterItem As VelratoPlanFilter)
         Dim value = (If(filterItem.Value, "")).Trim()
         If value = "" Then Return
         conditions.Add(sqlExpression & " LIKE N'%" & SilaCanonicalTerms.EscapeSqlLikeValue(value) & "%'")
     End Sub
 
-    Private Shared Sub AppendLikeOrEqualsCondition(conditions As List(Of String), sqlExpression As String, filterItem As SilaPlanFilter)
+    Private Shared Sub AppendLikeOrEqualsCondition(conditions As List(Of String), sqlExpression As String, filterItem As VelratoPlanFilter)
         Dim value = (If(filterItem.Value, "")).Trim()
         If value = "" Then Return
 

@@ -390,7 +390,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
         ' check.
         Dim clone As SilaQueryPlan = If(plan Is Nothing, New SilaQueryPlan, plan.ClonePlan())
         If clone.DateRange Is Nothing Then
-            clone.DateRange = New SilaPlanDateRange
+            clone.DateRange = New VelratoPlanDateRange
         End If
         clone.DateRange.Kind = "none"
         clone.DateRange.From = ""

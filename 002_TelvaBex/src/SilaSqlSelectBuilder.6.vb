@@ -122,7 +122,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
     ''' </summary>
     Private Shared Function GetStatementAccountDisplayName(ByVal plan As SilaQueryPlan) As String
         If plan IsNot Nothing AndAlso plan.Entities IsNot Nothing AndAlso plan.Entities.Account IsNot Nothing Then
-            Dim account As SilaEntityRef = plan.Entities.Account
+            Dim account As VelratoEntityRef = plan.Entities.Account
             If Not String.IsNullOrWhiteSpace(account.Name) Then Return account.Name.Trim()
             If Not String.IsNullOrWhiteSpace(account.Text) Then Return account.Text.Trim()
             If Not String.IsNullOrWhiteSpace(account.Code) Then Return account.Code.Trim()
@@ -150,7 +150,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
     ''' or a value that does not parse. Callers must skip an empty string rather than append it.
     ''' </summary>
     Private Shared Function BuildStatementNumericFilterCondition(ByVal columnExpression As String,
-                                                                 ByVal filterItem As SilaPlanFilter) As String
+                                                                 ByVal filterItem As VelratoPlanFilter) As String
         If String.IsNullOrWhiteSpace(columnExpression) OrElse filterItem Is Nothing Then Return ""
 
         Dim normalizedOperator As String = NormalizeStatementComparisonOperator(filterItem.Operator)
@@ -181,7 +181,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
     End Function
 
     Private Shared Function BuildStatementTextFilterCondition(ByVal columnExpression As String,
-                                                              ByVal filterItem As SilaPlanFilter) As String
+                                                              ByVal filterItem As VelratoPlanFilter) As String
         If String.IsNullOrWhiteSpace(columnExpression) OrElse filterItem Is Nothing Then Return ""
 
         Dim normalizedOperator As String = NormalizeStatementComparisonOperator(filterItem.Operator)
@@ -436,7 +436,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
     Private Shared Function HasFilter(ByVal plan As SilaQueryPlan, ByVal fieldName As String) As Boolean
         If plan Is Nothing OrElse plan.Filters Is Nothing Then Return False
 
-        For Each filterItem As SilaPlanFilter In plan.Filters
+        For Each filterItem As VelratoPlanFilter In plan.Filters
             If filterItem Is Nothing Then Continue For
             ' Matches the field name case-insensitively and skips null filter entries. A null plan
             ' or null filter list means no filter.

@@ -33,7 +33,7 @@ Partial Public NotInheritable Class SilaSqlSelectBuilder
         Return False
     End Function
 
-    Private Shared Function BuildInventoryAnalyticsNumericCondition(columnExpression As String, filterItem As SilaPlanFilter) As String
+    Private Shared Function BuildInventoryAnalyticsNumericCondition(columnExpression As String, filterItem As VelratoPlanFilter) As String
         If filterItem Is Nothing OrElse String.IsNullOrWhiteSpace(columnExpression) Then Return ""
 
         Dim op = If(filterItem.Operator, "").Trim().ToLowerInvariant()

@@ -84,7 +84,7 @@ Public NotInheritable Class SilaStoreDesktop
                                                      End If
                                                  End Sub
     End Sub
-    Public Shared Function ApproveFromDesktop(ByVal owner As Windows.Forms.Form, ByVal repo As SilaStoreRepository, ByVal id As Guid, ByVal acceptPrice As Boolean) As SilaInvoiceEntrySaveResult
+    Public Shared Function ApproveFromDesktop(ByVal owner As Windows.Forms.Form, ByVal repo As SilaStoreRepository, ByVal id As Guid, ByVal acceptPrice As Boolean) As VelratoInvoiceEntrySaveResult
         ' A negative shift means no financial shift was chosen. The approval is refused before any
         ' order is touched.
         Dim shift = SilaShiftService.EnsureFinancialShift(owner) : If shift < 0 Then Throw New InvalidOperationException("لم يتم تحديد وردية للاعتماد")

@@ -211,7 +211,7 @@ Public NotInheritable Class SilaStoreDiagnostics
             ' error even if earlier notifications arrived.
             If paused <> "" Then
                 Add(list, "الربط", "إرسال الإشعارات", "error",
-                    "متوقف: " & SilaStoreConnectionTest.DescribeCode(paused),
+                    "متوقف: " & VelratoStoreConnectionTest.DescribeCode(paused),
                     "صحح السبب ثم «إعادة محاولة المتعثر».")
             ElseIf lastSent IsNot Nothing AndAlso Not IsDBNull(lastSent) Then
                 Add(list, "الربط", "إرسال الإشعارات", "ok",
@@ -222,7 +222,7 @@ Public NotInheritable Class SilaStoreDiagnostics
                 ' recorded but nothing has been delivered, it becomes a warning.
                 Add(list, "الربط", "إرسال الإشعارات", If(code = "", "info", "warn"),
                     If(code = "", "لم يصل أي إشعار بعد.",
-                       "لم يصل أي إشعار بعد؛ آخر رد: " & SilaStoreConnectionTest.DescribeCode(code)),
+                       "لم يصل أي إشعار بعد؛ آخر رد: " & VelratoStoreConnectionTest.DescribeCode(code)),
                     "انشر صنفًا وانتظر دورة الربط (15 ثانية).")
             End If
 
@@ -368,7 +368,7 @@ Public NotInheritable Class SilaStoreDiagnostics
     ''' <summary>
     ''' يحفظ نتيجة اختبار الاتصال بالمتجر، ويُسجَّل رمزها في سجل العمليات.
     ''' </summary>
-    Public Shared Sub RecordTest(repo As SilaStoreRepository, outcome As SilaStoreConnectionTest.Outcome)
+    Public Shared Sub RecordTest(repo As SilaStoreRepository, outcome As VelratoStoreConnectionTest.Outcome)
         ' A missing result is recorded under the code invalid_input.
         Dim code = If(outcome.Result Is Nothing, "invalid_input", outcome.Result.Code)
         Using cn = repo.Open()

@@ -134,7 +134,7 @@ Public NotInheritable Class SilaStoreOrderNotifications
     End Function
 
     ''' <summary>Reopens by RequestID only after a fresh two-sided authorization predicate passes.</summary>
-    Public Shared Function OpenNotice(owner As Form, displayed As SilaReminderItem) As Boolean
+    Public Shared Function OpenNotice(owner As Form, displayed As VelratoReminderItem) As Boolean
         If displayed Is Nothing OrElse displayed.SourceKind <> ReminderKind OrElse displayed.ActionType <> ReminderAction Then _
             Return False
         Dim connectionString = OBJ.SQLconn.ConnectionString
@@ -159,11 +159,11 @@ Public NotInheritable Class SilaStoreOrderNotifications
         End Using
         ' When invoked, the callback rechecks session generation, connection, user and permission,
         ' and throws if any changed after authorization.
-        Dim generation = SilaSessionContext.Current.CacheKey
+        Dim generation = VelratoSessionContext.Current.CacheKey
         Dim repository = New SilaStoreRepository(
             connectionString, actor,
             Sub()
-                If generation <> SilaSessionContext.Current.CacheKey OrElse
+                If generation <> VelratoSessionContext.Current.CacheKey OrElse
                    connectionString <> OBJ.SQLconn.ConnectionString OrElse
                    actor <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse
                    Not SilaStoreOrderNotifications.CanReceive(connectionString, actor) Then

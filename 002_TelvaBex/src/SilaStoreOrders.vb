@@ -120,10 +120,10 @@ Public NotInheritable Class SilaStoreOrders
         Return True
     End Function
 
-    Private Shared Function BuildDraft(C As SqlConnection, tx As SqlTransaction, settings As DataRow, body As JObject) As SilaInvoiceEntryDraft
+    Private Shared Function BuildDraft(C As SqlConnection, tx As SqlTransaction, settings As DataRow, body As JObject) As VelratoInvoiceEntryDraft
         ' Orders post to the guest account unless external_user_id maps to a customer. A missing
         ' discount is 0.
-        Dim d As New SilaInvoiceEntryDraft With {.MainFormType = 5, .SheetId = CInt(settings("PreliminarySheetID")), .StoreId = CInt(settings("StoreID")), .AccountId = CInt(settings("GuestAccountID")), .CurrID = ID(body, "currency_id"), .Discount = Number(body, "discount", True)}
+        Dim d As New VelratoInvoiceEntryDraft With {.MainFormType = 5, .SheetId = CInt(settings("PreliminarySheetID")), .StoreId = CInt(settings("StoreID")), .AccountId = CInt(settings("GuestAccountID")), .CurrID = ID(body, "currency_id"), .Discount = Number(body, "discount", True)}
         Dim shipping = Number(body, "shipping", True)
         If shipping <> 0D AndAlso IsDBNull(settings("ShippingItemID")) Then Throw New InvalidOperationException("STORE_SHIPPING_REQUIRES_MAPPING")
 
@@ -165,7 +165,7 @@ Public NotInheritable Class SilaStoreOrders
             Dim acceptedPrice = Decimal.Round((CDec(quote.Rows(0)("Price")) * CDec(quote.Rows(0)("CurrencyRate"))) / d.CurrSarf, 3)
             If acceptedPrice <> price Then d.Note &= vbCrLf & "اختلاف سعر الصنف " & item.ToString() & ": الطلب " & price.ToString(Globalization.CultureInfo.InvariantCulture) & " / الحالي " & acceptedPrice.ToString(Globalization.CultureInfo.InvariantCulture)
             ' Kmia is in base units, for example 2 units with factor 12 gives 24.
-            d.Items.Add(New SilaInvoiceEntryLineDraft With {.ItemId = item, .ItemName = CStr(info.Rows(0)("ItemName")), .UnitID = unit, .UnitKmia = conv, .FatoraKmia = q, .Kmia = q * conv, .Price = price, .LineTotal = Decimal.Round(price * q, 3), .ItemCost = If(IsDBNull(info.Rows(0)("ItemCost")), 0D, CDec(info.Rows(0)("ItemCost"))), .Note = CStr(r("note"))})
+            d.Items.Add(New VelratoInvoiceEntryLineDraft With {.ItemId = item, .ItemName = CStr(info.Rows(0)("ItemName")), .UnitID = unit, .UnitKmia = conv, .FatoraKmia = q, .Kmia = q * conv, .Price = price, .LineTotal = Decimal.Round(price * q, 3), .ItemCost = If(IsDBNull(info.Rows(0)("ItemCost")), 0D, CDec(info.Rows(0)("ItemCost"))), .Note = CStr(r("note"))})
         Next
         If shipping > 0D Then
             Dim s = SilaStoreRepository.Table(C, tx, "SELECT i.ItemID,i.ItemName,u.UnitID,u.UnitKmia FROM dbo.TblItem i JOIN dbo.TblUnity u ON u.ItemID=i.ItemID AND u.UnitDefult=1 WHERE i.ItemID=@i AND i.ItemType=1 AND ISNULL(i.Del,0)=0", "@i", settings("ShippingItemID"))
@@ -173,7 +173,7 @@ Public NotInheritable Class SilaStoreOrders
             Dim r = s.Rows(0)
             ' Shipping is one unit at the shipping price. Approve recognises this line by the
             ' shipping item id together with this exact note text.
-            d.Items.Add(New SilaInvoiceEntryLineDraft With {.ItemId = CInt(r("ItemID")), .ItemName = CStr(r("ItemName")), .UnitID = CInt(r("UnitID")), .UnitKmia = CDec(r("UnitKmia")), .FatoraKmia = 1D, .Kmia = CDec(r("UnitKmia")), .Price = shipping, .LineTotal = shipping, .ItemCost = 0D, .Note = "رسوم شحن طلب المتجر"})
+            d.Items.Add(New VelratoInvoiceEntryLineDraft With {.ItemId = CInt(r("ItemID")), .ItemName = CStr(r("ItemName")), .UnitID = CInt(r("UnitID")), .UnitKmia = CDec(r("UnitKmia")), .FatoraKmia = 1D, .Kmia = CDec(r("UnitKmia")), .Price = shipping, .LineTotal = shipping, .ItemCost = 0D, .Note = "رسوم شحن طلب المتجر"})
         End If
         Dim total = Decimal.Round(d.Items.Sum(Function(l) l.LineTotal) - d.Discount, 3)
         If total <= 0D OrElse total <> Number(body, "total") Then Throw New InvalidOperationException("STORE_TOTAL_MISMATCH")
@@ -184,12 +184,12 @@ Public NotInheritable Class SilaStoreOrders
     ''' Idempotent. Once SalesID is set, the stored sale is returned without redoing anything.
     ''' Serializable isolation plus the locks below keep the checked rows unchanged until commit.
     ''' </summary>
-    Public Shared Function Approve(repo As SilaStoreRepository, request As Guid, acceptPriceDifference As Boolean, Optional shift As Long = 0) As SilaInvoiceEntrySaveResult
+    Public Shared Function Approve(repo As SilaStoreRepository, request As Guid, acceptPriceDifference As Boolean, Optional shift As Long = 0) As VelratoInvoiceEntrySaveResult
         Using C = repo.Open(), tx = C.BeginTransaction(IsolationLevel.Serializable)
             repo.Demand(C, tx, "ChStoreOrders")
             Dim o = SilaStoreRepository.Table(C, tx, "SELECT * FROM sila_store.Inbox WITH(UPDLOCK,HOLDLOCK) WHERE RequestID=@id", "@id", request).Rows(0)
             If Not IsDBNull(o("SalesID")) Then
-                Return New SilaInvoiceEntrySaveResult With {.FatoraID = CInt(o("SalesID")), .DocumentType = CInt(o("SalesSheetID")), .DocumentNo = CStr(o("SalesNo"))}
+                Return New VelratoInvoiceEntrySaveResult With {.FatoraID = CInt(o("SalesID")), .DocumentType = CInt(o("SalesSheetID")), .DocumentNo = CStr(o("SalesNo"))}
             End If
             If CStr(o("Status")) = "cancelled" OrElse IsDBNull(o("PreliminaryID")) Then Throw New InvalidOperationException("STORE_ORDER_NOT_APPROVABLE")
             Dim s = SilaStoreRepository.Table(C, tx, "SELECT * FROM sila_store.Settings WHERE Id=1").Rows(0)
@@ -199,7 +199,7 @@ Public NotInheritable Class SilaStoreOrders
             If f.Rows.Count <> 1 Then Throw New InvalidOperationException("STORE_PRELIMINARY_CHANGED")
             ' A nonzero FatoraBusy blocks approval.
             If Not IsDBNull(f.Rows(0)("FatoraBusy")) AndAlso CInt(f.Rows(0)("FatoraBusy")) <> 0 Then Throw New InvalidOperationException("STORE_PRELIMINARY_OPEN_FOR_EDIT")
-            Dim h = f.Rows(0), body = Parse(CStr(o("Payload"))), d As New SilaInvoiceEntryDraft
+            Dim h = f.Rows(0), body = Parse(CStr(o("Payload"))), d As New VelratoInvoiceEntryDraft
             ' Header values come from the stored preliminary, not from the payload.
             d.MainFormType = 1 : d.SheetId = CInt(s("SalesSheetID")) : d.StoreId = CInt(h("StoreID")) : d.AccountId = CInt(h("TreeID")) : d.CurrID = CInt(h("CurrID")) : d.CurrSarf = CDec(h("CurrSarf")) : d.Discount = CDec(h("CurrFatoraAlkhasm")) : d.CostCenterId = CInt(h("TreeCostID")) : d.Note = CStr(h("FatoraNote"))
             If d.StoreId <> CInt(s("StoreID")) Then Throw New InvalidOperationException("STORE_WAREHOUSE_CHANGED")
@@ -240,7 +240,7 @@ Public NotInheritable Class SilaStoreOrders
                     ' the current quote differs.
                     If Not acceptPriceDifference AndAlso price <> Decimal.Round((CDec(quote("Price")) * CDec(quote("CurrencyRate"))) / d.CurrSarf, 3) Then Throw New InvalidOperationException("STORE_PRICE_CHANGED_REVIEW_REQUIRED")
                 End If
-                d.Items.Add(New SilaInvoiceEntryLineDraft With {.ItemId = item, .ItemName = CStr(info.Rows(0)("ItemName")), .UnitID = CInt(R("UnitID")), .UnitKmia = conv, .FatoraKmia = q, .Kmia = q * conv, .Price = price, .LineTotal = Decimal.Round(price * q, 3), .ItemCost = CDec(info.Rows(0)("ItemCost")), .Note = CStr(R("Note"))})
+                d.Items.Add(New VelratoInvoiceEntryLineDraft With {.ItemId = item, .ItemName = CStr(info.Rows(0)("ItemName")), .UnitID = CInt(R("UnitID")), .UnitKmia = conv, .FatoraKmia = q, .Kmia = q * conv, .Price = price, .LineTotal = Decimal.Round(price * q, 3), .ItemCost = CDec(info.Rows(0)("ItemCost")), .Note = CStr(R("Note"))})
             Next
             ' Zero lines, or a total that differs from the preliminary's stored net, falls through
             ' to STORE_TOTAL_MISMATCH.

@@ -13,7 +13,7 @@ Public NotInheritable Class SilaStoreResolver
     ''' Text takes precedence over Name. Blank lookup text returns a result with neither a resolved
     ''' entity nor suggestions.
     ''' </summary>
-    Public Shared Function Resolve(storeRef As SilaEntityRef, Optional logContext As SilaAiLogContext = Nothing) As SilaEntityResolutionResult
+    Public Shared Function Resolve(storeRef As VelratoEntityRef, Optional logContext As SilaAiLogContext = Nothing) As SilaEntityResolutionResult
 
         Dim storeLookupText As String = ""
         If storeRef IsNot Nothing Then
@@ -57,7 +57,7 @@ ORDER BY MatchScore DESC, StoreName",
             dt = SearchApproximateStores(storeLookupText, logContext)
 
             For Each row As DataRow In dt.Rows
-                result.Suggestions.Add(New SilaSuggestionOption() With {
+                result.Suggestions.Add(New VelratoSuggestionOption() With {
                     .EntityType = "store",
                     .EntityId = Convert.ToInt32(row("StoreID")),
                     .Label = Convert.ToString(row("StoreName")).Trim(),
@@ -74,7 +74,7 @@ ORDER BY MatchScore DESC, StoreName",
         If dt.Rows.Count = 1 OrElse HasOneStrongStoreMatch(dt) Then
             ' An exact or prefix hit is marked deterministic, and anything weaker is marked
             ' contains.
-            result.ResolvedEntity = New SilaEntityRef("store") With {
+            result.ResolvedEntity = New VelratoEntityRef("store") With {
                 .Id = Convert.ToInt32(dt.Rows(0)("StoreID")),
                 .Name = Convert.ToString(dt.Rows(0)("StoreName")).Trim(),
                 .Text = Convert.ToString(dt.Rows(0)("StoreName")).Trim(),
@@ -87,7 +87,7 @@ ORDER BY MatchScore DESC, StoreName",
         ' Several rows remain with no single strong match, so all of them are offered in SQL
         ' order.
         For Each row As DataRow In dt.Rows
-            result.Suggestions.Add(New SilaSuggestionOption() With {
+            result.Suggestions.Add(New VelratoSuggestionOption() With {
                 .EntityType = "store",
                 .EntityId = Convert.ToInt32(row("StoreID")),
                 .Label = Convert.ToString(row("StoreName")).Trim(),
@@ -247,7 +247,7 @@ ORDER BY StoreName",
     ''' Permission is checked before querying. A non-positive id, a denied store or a missing row
     ''' all return Nothing.
     ''' </summary>
-    Public Shared Function LookupById(storeId As Integer, Optional logContext As SilaAiLogContext = Nothing) As SilaEntityRef
+    Public Shared Function LookupById(storeId As Integer, Optional logContext As SilaAiLogContext = Nothing) As VelratoEntityRef
         If storeId <= 0 Then Return Nothing
         If Not SilaPermissionService.CanUseStoreForCurrentContext(storeId, logContext) Then Return Nothing
 
@@ -264,7 +264,7 @@ WHERE StoreID = @id",
 
         If dt.Rows.Count <> 1 Then Return Nothing
 
-        Return New SilaEntityRef("store") With {
+        Return New VelratoEntityRef("store") With {
             .Id = Convert.ToInt32(dt.Rows(0)("StoreID")),
             .Name = Convert.ToString(dt.Rows(0)("StoreName")).Trim(),
             .Text = Convert.ToString(dt.Rows(0)("StoreName")).Trim(),

@@ -16,7 +16,7 @@ Public NotInheritable Class SilaStoreSecrets
         Dim parts = New SqlClient.SqlConnectionStringBuilder(connection)
         ' Server and database are lowercased so differently cased connection strings map to the
         ' same file; the key makes each connector's file distinct.
-        Return BitConverter.ToString(SilaStoreImages.Hash(Encoding.UTF8.GetBytes(
+        Return BitConverter.ToString(VelratoStoreImages.Hash(Encoding.UTF8.GetBytes(
             parts.DataSource.ToLowerInvariant() & "|" & parts.InitialCatalog.ToLowerInvariant() & "|" & key.ToString()))).Replace("-", "") & ".bin"
     End Function
 

@@ -3,7 +3,7 @@ Imports Newtonsoft.Json.Linq
 Friend NotInheritable Class SilaStudioAnalystBrain
     Implements ISilaStudioBrain
 
-    Public Async Function AskAsync(context As SilaReportStudioContext, prompt As String, current As JObject, history As JArray, progress As Action(Of String), token As Threading.CancellationToken) As Threading.Tasks.Task(Of SilaStudioOutcome) Implements ISilaStudioBrain.AskAsync
+    Public Async Function AskAsync(context As VelratoReportStudioContext, prompt As String, current As JObject, history As JArray, progress As Action(Of String), token As Threading.CancellationToken) As Threading.Tasks.Task(Of SilaStudioOutcome) Implements ISilaStudioBrain.AskAsync
         ' Task.Run keeps the analyst off the calling thread. ConfigureAwait(True) resumes on the
         ' captured context. A token cancelled before the start cancels the task, and Await then
         ' throws.

@@ -11,7 +11,7 @@ Friend NotInheritable Class SilaStudioOutcome
     Public Property Message As String
     Public Property Choices As JArray
     Public Property Suggestions As JArray
-    Public Property Run As SilaReportRunResult
+    Public Property Run As VelratoReportRunResult
 
     Friend Shared Function Result(definition As JObject, message As String, Optional suggestions As JArray = Nothing) As SilaStudioOutcome
         Return New SilaStudioOutcome With {.Kind = "result", .Definition = definition, .Message = If(message, ""), .Choices = New JArray(), .Suggestions = If(suggestions, New JArray())}
@@ -55,7 +55,7 @@ Friend NotInheritable Class SilaStudioScriptedBrain
         Steps.Add(text)
     End Sub
 
-    Public Function AskAsync(context As SilaReportStudioContext, prompt As String, current As JObject, history As JArray, progress As Action(Of String), token As Threading.CancellationToken) As Threading.Tasks.Task(Of SilaStudioOutcome) Implements ISilaStudioBrain.AskAsync
+    Public Function AskAsync(context As VelratoReportStudioContext, prompt As String, current As JObject, history As JArray, progress As Action(Of String), token As Threading.CancellationToken) As Threading.Tasks.Task(Of SilaStudioOutcome) Implements ISilaStudioBrain.AskAsync
         Prompts.Add(prompt)
         If progress IsNot Nothing Then
             ' Every call reports the whole Steps list again. Steps is never cleared between calls.

@@ -10,11 +10,11 @@ Public NotInheritable Class SilaSuggestionEngine
     Private Sub New()
     End Sub
 
-    Public Shared Function Build(plan As SilaQueryPlan, resolution As SilaResolutionResult, chatId As Long, Optional logContext As SilaAiLogContext = Nothing) As SilaSuggestionBuildResult
+    Public Shared Function Build(plan As SilaQueryPlan, resolution As VelratoResolutionResult, chatId As Long, Optional logContext As SilaAiLogContext = Nothing) As VelratoSuggestionBuildResult
         SilaAiRuntimeLogger.MarkStage(logContext, "suggestion")
 
         Try
-            Dim builtResult As New SilaSuggestionBuildResult()
+            Dim builtResult As New VelratoSuggestionBuildResult()
 
             ' Only Ambiguities(0) is handled. With no ambiguity, only a message is returned and
             ' PendingSession stays unset.
@@ -23,9 +23,9 @@ Public NotInheritable Class SilaSuggestionEngine
                 Return builtResult
             End If
 
-            Dim ambiguity As SilaPlanAmbiguity = resolution.Ambiguities(0)
+            Dim ambiguity As VelratoPlanAmbiguity = resolution.Ambiguities(0)
             Dim sourceOptionCount As Integer = If(ambiguity.Options Is Nothing, 0, ambiguity.Options.Count)
-            Dim rankedOptions As List(Of SilaSuggestionOption) = RankOptions(ambiguity, chatId, logContext)
+            Dim rankedOptions As List(Of VelratoSuggestionOption) = RankOptions(ambiguity, chatId, logContext)
             ' When true, the prompt says only the top 20 are shown.
             Dim limitApplied As Boolean = sourceOptionCount > rankedOptions.Count
             ' The session id is the first 12 hex characters of a GUID. The whole plan is
@@ -61,8 +61,8 @@ Public NotInheritable Class SilaSuggestionEngine
     ''' mode rank, plus this chat's pick score. For example, 0.75 + 0.5 + 3 (contains) + 0 gives
     ''' 4.25.
     ''' </summary>
-    Private Shared Function RankOptions(ambiguity As SilaPlanAmbiguity, chatId As Long, logContext As SilaAiLogContext) As List(Of SilaSuggestionOption)
-        Dim result As New List(Of SilaSuggestionOption)()
+    Private Shared Function RankOptions(ambiguity As VelratoPlanAmbiguity, chatId As Long, logContext As SilaAiLogContext) As List(Of VelratoSuggestionOption)
+        Dim result As New List(Of VelratoSuggestionOption)()
         If ambiguity Is Nothing OrElse ambiguity.Options Is Nothing Then Return result
 
         For Each optionItem In ambiguity.Options
@@ -70,7 +70,7 @@ Public NotInheritable Class SilaSuggestionEngine
             If optionItem Is Nothing Then Continue For
             Dim similarityScore As Decimal = SilaCanonicalTerms.SimilarityScore(ambiguity.SourceText, optionItem.Label)
 
-            Dim candidate As New SilaSuggestionOption() With {
+            Dim candidate As New VelratoSuggestionOption() With {
                 .EntityType = optionItem.EntityType,
                 .EntityId = optionItem.EntityId,
                 .Label = optionItem.Label,
@@ -100,7 +100,7 @@ Public NotInheritable Class SilaSuggestionEngine
     ''' Zero options give a no-suggestions message. Invoice plans asking for a document_type or
     ''' sheet get a shorter invoice-book prompt.
     ''' </summary>
-    Private Shared Function BuildMessageText(plan As SilaQueryPlan, ambiguity As SilaPlanAmbiguity, optionCount As Integer, limitApplied As Boolean) As String
+    Private Shared Function BuildMessageText(plan As SilaQueryPlan, ambiguity As VelratoPlanAmbiguity, optionCount As Integer, limitApplied As Boolean) As String
         Dim entityLabel As String = "الكيان"
         Select Case (If(ambiguity Is Nothing, "", ambiguity.EntityType) & "").Trim().ToLowerInvariant()
             Case "item" : entityLabel = "الصنف"
@@ -170,7 +170,7 @@ Public NotInheritable Class SilaSuggestionEngine
     ''' Joins route, entity type and source text with colons, or returns the source text alone when
     ''' both prefixes are blank. The source text keeps its case.
     ''' </summary>
-    Private Shared Function BuildSemanticSignature(plan As SilaQueryPlan, ambiguity As SilaPlanAmbiguity) As String
+    Private Shared Function BuildSemanticSignature(plan As SilaQueryPlan, ambiguity As VelratoPlanAmbiguity) As String
         Dim routeType As String = BuildRouteType(plan)
         Dim entityType As String = (If(ambiguity Is Nothing, "", ambiguity.EntityType) & "").Trim().ToLowerInvariant()
         Dim sourceText As String = (If(ambiguity Is Nothing, "", ambiguity.SourceText) & "").Trim()
@@ -190,7 +190,7 @@ Public NotInheritable Class SilaSuggestionEngine
     ''' SecondaryLabel takes precedence over the id. Left-padding to 20 zeros makes numeric codes
     ''' sort by value as strings, so 9 sorts before 12.
     ''' </summary>
-    Private Shared Function SortCode(optionItem As SilaSuggestionOption) As String
+    Private Shared Function SortCode(optionItem As VelratoSuggestionOption) As String
         If optionItem Is Nothing Then Return ""
         Dim sortCodeValue As String = (If(optionItem.SecondaryLabel, "")).Trim()
         If sortCodeValue = "" AndAlso optionItem.EntityId > 0 Then sortCodeValue = optionItem.EntityId.ToString()

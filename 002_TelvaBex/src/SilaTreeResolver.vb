@@ -11,7 +11,7 @@ Public NotInheritable Class SilaTreeResolver
     Private Sub New()
     End Sub
 
-    Public Shared Function Resolve(treeRef As SilaEntityRef, expectedEntityType As String,
+    Public Shared Function Resolve(treeRef As VelratoEntityRef, expectedEntityType As String,
                                    Optional logContext As SilaAiLogContext = Nothing) As SilaEntityResolutionResult
         ' Text is used first, then Name, then Code; the first non-empty one is searched.
         Dim sourceText As String = ""
@@ -86,7 +86,7 @@ Public NotInheritable Class SilaTreeResolver
     End Function
 
     Public Shared Function LookupById(treeId As Integer, entityType As String,
-                                      Optional logContext As SilaAiLogContext = Nothing) As SilaEntityRef
+                                      Optional logContext As SilaAiLogContext = Nothing) As VelratoEntityRef
         If treeId <= 0 Then Return Nothing
 
         ' Both the soft-delete and permission filters apply, so a deleted or hidden ID returns
@@ -141,8 +141,8 @@ Public NotInheritable Class SilaTreeResolver
     ''' برای اشاره به حساب والد: فرزندان نهایی (بدون نوده) در همان زیرشاخه را پیشنهاد می‌دهد.
     ''' </summary>
     Public Shared Function BuildLeafChildAccountSuggestions(parentTreeId As Integer,
-                                                            Optional logContext As SilaAiLogContext = Nothing) As List(Of SilaSuggestionOption)
-        Dim options As New List(Of SilaSuggestionOption)
+                                                            Optional logContext As SilaAiLogContext = Nothing) As List(Of VelratoSuggestionOption)
+        Dim options As New List(Of VelratoSuggestionOption)
         If parentTreeId <= 0 Then Return options
 
         ' Deleted rows are filtered at every recursion level, so a deleted account hides its whole
@@ -203,7 +203,7 @@ Public NotInheritable Class SilaTreeResolver
             If tid > 0 Then
                 ' EntityType is always "account" and Score is always 0.95 here, whatever entity
                 ' type the caller resolves.
-                options.Add(New SilaSuggestionOption() With {
+                options.Add(New VelratoSuggestionOption() With {
                     .EntityType = "account",
                     .EntityId = tid,
                     .Label = nm,
@@ -403,8 +403,8 @@ Public NotInheritable Class SilaTreeResolver
         Return result
     End Function
 
-    Private Shared Function BuildEntity(row As DataRow, entityType As String, matchMode As String) As SilaEntityRef
-        Return New SilaEntityRef(entityType) With {
+    Private Shared Function BuildEntity(row As DataRow, entityType As String, matchMode As String) As VelratoEntityRef
+        Return New VelratoEntityRef(entityType) With {
             .Id = Convert.ToInt32(row("TreeID")),
             .Name = OneLine(Convert.ToString(row("TreeName"))),
             .Text = OneLine(Convert.ToString(row("TreeName"))),
@@ -414,10 +414,10 @@ Public NotInheritable Class SilaTreeResolver
         }
     End Function
 
-    Private Shared Function BuildOptions(dt As DataTable, entityType As String, matchMode As String, baseScore As Decimal) As List(Of SilaSuggestionOption)
-        Dim result As New List(Of SilaSuggestionOption)()
+    Private Shared Function BuildOptions(dt As DataTable, entityType As String, matchMode As String, baseScore As Decimal) As List(Of VelratoSuggestionOption)
+        Dim result As New List(Of VelratoSuggestionOption)()
         For Each row As DataRow In dt.Rows
-            result.Add(New SilaSuggestionOption() With {
+            result.Add(New VelratoSuggestionOption() With {
                 .EntityType = entityType,
                 .EntityId = Convert.ToInt32(row("TreeID")),
                 .Label = OneLine(Convert.ToString(row("TreeName"))),
@@ -429,8 +429,8 @@ Public NotInheritable Class SilaTreeResolver
         Return result
     End Function
 
-    Private Shared Function BuildOptionsWithScores(dt As DataTable, entityType As String, matchMode As String) As List(Of SilaSuggestionOption)
-        Dim result As New List(Of SilaSuggestionOption)()
+    Private Shared Function BuildOptionsWithScores(dt As DataTable, entityType As String, matchMode As String) As List(Of VelratoSuggestionOption)
+        Dim result As New List(Of VelratoSuggestionOption)()
         For Each row As DataRow In dt.Rows
             ' This default is used only when the table has no MatchScore column.
             Dim score As Decimal = 0.65D
@@ -438,7 +438,7 @@ Public NotInheritable Class SilaTreeResolver
                 Decimal.TryParse(Convert.ToString(row("MatchScore")), score)
             End If
 
-            result.Add(New SilaSuggestionOption() With {
+            result.Add(New VelratoSuggestionOption() With {
                 .EntityType = entityType,
                 .EntityId = Convert.ToInt32(row("TreeID")),
                 .Label = OneLine(Convert.ToString(row("TreeName"))),
@@ -540,14 +540,14 @@ Public NotInheritable Class SilaTreeResolver
         Return normalizedEntityType = "account" OrElse normalizedEntityType = "tree"
     End Function
 
-    Private Shared Sub LogAccountResolutionSuccess(logContext As SilaAiLogContext, entityRef As SilaEntityRef)
+    Private Shared Sub LogAccountResolutionSuccess(logContext As SilaAiLogContext, entityRef As VelratoEntityRef)
         If logContext IsNot Nothing AndAlso entityRef IsNot Nothing AndAlso IsAccountEntityType(entityRef.EntityType) Then
             If (If(entityRef.MatchMode, "")).Trim().ToLowerInvariant() = "exact" Then
             End If
         End If
     End Sub
 
-    Private Shared Sub LogAccountResolutionAmbiguous(logContext As SilaAiLogContext, entityType As String, sourceText As String, matchMode As String, options As List(Of SilaSuggestionOption))
+    Private Shared Sub LogAccountResolutionAmbiguous(logContext As SilaAiLogContext, entityType As String, sourceText As String, matchMode As String, options As List(Of VelratoSuggestionOption))
         If logContext IsNot Nothing Then
             Call IsAccountEntityType(entityType)
         End If

@@ -29,7 +29,7 @@ Friend NotInheritable Class SilaTrialBalanceProvider
     ''' The dataset stays listed but Implemented is False. Only the two date params are offered,
     ''' with no dimensions or measures.
     ''' </summary>
-    Public Overrides Function Describe(ByVal ctx As SilaReportStudioContext) As SilaReportDatasetMetadata
+    Public Overrides Function Describe(ByVal ctx As VelratoReportStudioContext) As SilaReportDatasetMetadata
         Dim metadata As New SilaReportDatasetMetadata() With {
             .DatasetId = Id,
             .Title = "ميزان المراجعة",
@@ -45,7 +45,7 @@ Friend NotInheritable Class SilaTrialBalanceProvider
     ''' Always returns Unavailable. It checks no report right and reads none of its arguments,
     ''' so no trial balance data leaves this provider.
     ''' </summary>
-    Public Overrides Function Load(ByVal ctx As SilaReportStudioContext, ByVal definition As SilaReportDefinition, ByVal resolvedPeriod As KeyValuePair(Of Date, Date), ByVal token As CancellationToken, ByVal errors As List(Of String)) As SilaReportProviderResult
+    Public Overrides Function Load(ByVal ctx As VelratoReportStudioContext, ByVal definition As VelratoReportDefinition, ByVal resolvedPeriod As KeyValuePair(Of Date, Date), ByVal token As CancellationToken, ByVal errors As List(Of String)) As SilaReportProviderResult
         Return SilaReportProviderResult.Failed(SilaReportProviderState.Unavailable, "موفّر ميزان المراجعة غير مطبّق بعد؛ مغلق حتى استخراج محوّل النطاق المعتمد.")
     End Function
 

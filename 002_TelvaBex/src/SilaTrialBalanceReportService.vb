@@ -34,12 +34,12 @@ Public NotInheritable Class SilaTrialBalanceReportService
             Return True
         End If
 
-        Dim draft As SilaTrialBalanceReportDraft = BuildDraft(text, logContext)
+        Dim draft As VelratoTrialBalanceReportDraft = BuildDraft(text, logContext)
 
         ' Resolution runs only for typed cost center text without an id. When no text was typed,
         ' BuildDraft may already have set the user's default id, which skips this block.
         If draft.CostCenterText <> "" AndAlso draft.CostCenterId <= 0 Then
-            Dim resolved As SilaEntityResolutionResult = SilaCostCenterResolver.Resolve(New SilaEntityRef("cost_center") With {
+            Dim resolved As SilaEntityResolutionResult = SilaCostCenterResolver.Resolve(New VelratoEntityRef("cost_center") With {
                                                                                         .Text = draft.CostCenterText
                                                                                     }, logContext)
 
@@ -85,11 +85,11 @@ Public NotInheritable Class SilaTrialBalanceReportService
             Return SilaProcessResult.CreateFailure("انتهت جلسة اختيار ميزان المراجعة. أرسل الطلب مرة أخرى.", "")
         End If
 
-        Dim draft As SilaTrialBalanceReportDraft = Nothing
+        Dim draft As VelratoTrialBalanceReportDraft = Nothing
         Try
             ' A JSON error is absorbed here. It ends in the null check below, which drops the
             ' pending session.
-            draft = JsonConvert.DeserializeObject(Of SilaTrialBalanceReportDraft)(pending.PendingPlanJson)
+            draft = JsonConvert.DeserializeObject(Of VelratoTrialBalanceReportDraft)(pending.PendingPlanJson)
         Catch ex As Exception
         End Try
 
@@ -106,7 +106,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
 
         ' The picked id is looked up again because the cost center may have changed since the
         ' picker was shown.
-        Dim costCenter As SilaEntityRef = SilaCostCenterResolver.LookupById(entityId, logContext)
+        Dim costCenter As VelratoEntityRef = SilaCostCenterResolver.LookupById(entityId, logContext)
         If costCenter Is Nothing OrElse Not costCenter.Id.HasValue Then
             Return SilaProcessResult.CreateFailure("مركز التكلفة المحدد لم يعد صالحاً.", "")
         End If
@@ -119,16 +119,16 @@ Public NotInheritable Class SilaTrialBalanceReportService
     End Function
 
     Private Shared Function BuildDraft(text As String,
-                                   logContext As SilaAiLogContext) As SilaTrialBalanceReportDraft
+                                   logContext As SilaAiLogContext) As VelratoTrialBalanceReportDraft
 
-        Dim draft As New SilaTrialBalanceReportDraft With {
+        Dim draft As New VelratoTrialBalanceReportDraft With {
         .OriginalText = If(text, "").Trim()
     }
 
         draft.ReportType = DetectReportType(draft.OriginalText, logContext)
 
-        Dim dateRange As SilaPlanDateRange =
-        SilaDateRangeResolver.Resolve(draft.OriginalText, New SilaPlanDateRange(), logContext)
+        Dim dateRange As VelratoPlanDateRange =
+        SilaDateRangeResolver.Resolve(draft.OriginalText, New VelratoPlanDateRange(), logContext)
 
         If dateRange IsNot Nothing AndAlso
        Not String.IsNullOrWhiteSpace(dateRange.From) AndAlso
@@ -190,16 +190,16 @@ Public NotInheritable Class SilaTrialBalanceReportService
     End Function
 
     Private Shared Function BuildCostCenterPicker(chatId As Long,
-                                                  draft As SilaTrialBalanceReportDraft,
-                                                  suggestions As IEnumerable(Of SilaSuggestionOption),
+                                                  draft As VelratoTrialBalanceReportDraft,
+                                                  suggestions As IEnumerable(Of VelratoSuggestionOption),
                                                   logContext As SilaAiLogContext) As SilaProcessResult
-        Dim options As New List(Of SilaSuggestionOption)()
+        Dim options As New List(Of VelratoSuggestionOption)()
         If suggestions IsNot Nothing Then
-            For Each option1 As SilaSuggestionOption In suggestions
+            For Each option1 As VelratoSuggestionOption In suggestions
                 If option1 IsNot Nothing AndAlso option1.EntityId > 0 Then
                     ' Options without an id are dropped. EntityType is rewritten to the trial
                     ' balance key so the pick is routed back through IsTrialBalancePendingType.
-                    options.Add(New SilaSuggestionOption() With {
+                    options.Add(New VelratoSuggestionOption() With {
                         .EntityType = EntityCostCenter,
                         .EntityId = option1.EntityId,
                         .Label = option1.Label,
@@ -226,7 +226,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
         Return SilaProcessResult.CreateNeedUserPick("اختر مركز تكلفة ميزان المراجعة:", picker, pending)
     End Function
 
-    Private Shared Function BuildAndExport(draft As SilaTrialBalanceReportDraft,
+    Private Shared Function BuildAndExport(draft As VelratoTrialBalanceReportDraft,
                                            logContext As SilaAiLogContext) As SilaProcessResult
         Try
             Dim dt As DataTable = BuildTrialBalanceData(draft, logContext)
@@ -263,7 +263,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
             Return SilaProcessResult.CreateFailure("تعذر تجهيز ميزان المراجعة. راجع الفترة أو مركز التكلفة ثم أعد المحاولة.", "")
         End Try
     End Function
-    Private Shared Function BuildTrialBalanceData(draft As SilaTrialBalanceReportDraft,
+    Private Shared Function BuildTrialBalanceData(draft As VelratoTrialBalanceReportDraft,
                                               logContext As SilaAiLogContext) As DataTable
 
         ' Each predicate is placed directly after WHERE, so it must be a complete condition on its
@@ -455,7 +455,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
         Next
     End Sub
 
-    Private Shared Function ExportOriginalReport(draft As SilaTrialBalanceReportDraft,
+    Private Shared Function ExportOriginalReport(draft As VelratoTrialBalanceReportDraft,
                                              source As DataTable,
                                              logContext As SilaAiLogContext) As SilaPdfExportResult
 
@@ -484,7 +484,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
 
         Return pdf
     End Function
-    Private Shared Function ExportOriginalReportCore(draft As SilaTrialBalanceReportDraft,
+    Private Shared Function ExportOriginalReportCore(draft As VelratoTrialBalanceReportDraft,
                                                      source As DataTable,
                                                      logContext As SilaAiLogContext) As SilaPdfExportResult
 
@@ -526,7 +526,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
             .Title = "ميزان المراجعة"
         }
     End Function
-    Private Shared Function ExportFallbackReport(draft As SilaTrialBalanceReportDraft,
+    Private Shared Function ExportFallbackReport(draft As VelratoTrialBalanceReportDraft,
                                              source As DataTable,
                                              logContext As SilaAiLogContext) As SilaPdfExportResult
 
@@ -595,7 +595,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
         Return SilaPdfResultExporter.Export(report, logContext)
     End Function
     Private Shared Sub ApplyReportTypeToOriginalReport(report As RptMezanAlmoraja,
-                                                       draft As SilaTrialBalanceReportDraft)
+                                                       draft As VelratoTrialBalanceReportDraft)
         ' Any type other than detail or summary shows both bands and shades the detail rows.
         Select Case If(draft.ReportType, "").Trim().ToLowerInvariant()
             Case "detail"
@@ -659,7 +659,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
         Catch
         End Try
     End Sub
-    Private Shared Function BuildOriginalReportTitle(draft As SilaTrialBalanceReportDraft) As String
+    Private Shared Function BuildOriginalReportTitle(draft As VelratoTrialBalanceReportDraft) As String
 
         Dim baseTitle As String
 
@@ -716,7 +716,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
     ''' Applies the cost center tied to the user's session when the request names none. The id is
     ''' set even if the name lookup fails, in which case the title shows the id.
     ''' </summary>
-    Private Shared Sub ApplyDefaultUserCostCenter(draft As SilaTrialBalanceReportDraft,
+    Private Shared Sub ApplyDefaultUserCostCenter(draft As VelratoTrialBalanceReportDraft,
                                               logContext As SilaAiLogContext)
         Dim session As SilaTelegramAuthSession = Nothing
 
@@ -726,7 +726,7 @@ Public NotInheritable Class SilaTrialBalanceReportService
 
             draft.CostCenterId = session.TreeCostID
 
-            Dim costCenter As SilaEntityRef = SilaCostCenterResolver.LookupById(session.TreeCostID, logContext)
+            Dim costCenter As VelratoEntityRef = SilaCostCenterResolver.LookupById(session.TreeCostID, logContext)
             If costCenter IsNot Nothing Then
                 draft.CostCenterName = If(costCenter.Name, "")
             End If

@@ -66,7 +66,7 @@ Public NotInheritable Class SilaUserHistoryService
         WriteTelegramHistory(0, 0, harakaType, wasf, logContext)
     End Sub
 
-    Public Shared Sub WriteReceiptSaved(draft As SilaReceiptEntryDraft, saveResult As SilaReceiptEntrySaveResult, logContext As SilaAiLogContext)
+    Public Shared Sub WriteReceiptSaved(draft As VelratoReceiptEntryDraft, saveResult As VelratoReceiptEntrySaveResult, logContext As SilaAiLogContext)
         If draft Is Nothing OrElse saveResult Is Nothing Then
             Exit Sub
         End If
@@ -84,14 +84,14 @@ Public NotInheritable Class SilaUserHistoryService
         WriteTelegramHistory(saveResult.DocumentType, saveResult.EsalID, "إنشاء إيصال Telegram AI", wasf, logContext)
     End Sub
 
-    Public Shared Sub WriteInvoiceSaved(draft As SilaInvoiceEntryDraft, saveResult As SilaInvoiceEntrySaveResult, logContext As SilaAiLogContext)
+    Public Shared Sub WriteInvoiceSaved(draft As VelratoInvoiceEntryDraft, saveResult As VelratoInvoiceEntrySaveResult, logContext As SilaAiLogContext)
         If draft Is Nothing OrElse saveResult Is Nothing Then
             Exit Sub
         End If
 
         Dim gross As Decimal = 0D
         If draft.Items IsNot Nothing Then
-            For Each item As SilaInvoiceEntryLineDraft In draft.Items
+            For Each item As VelratoInvoiceEntryLineDraft In draft.Items
                 If item IsNot Nothing Then gross += item.LineTotal
             Next
         End If
@@ -110,7 +110,7 @@ Public NotInheritable Class SilaUserHistoryService
         WriteTelegramHistory(saveResult.DocumentType, saveResult.FatoraID, "إنشاء فاتورة Telegram AI", wasf, logContext)
     End Sub
 
-    Public Shared Sub WriteInvoiceApproved(draft As SilaInvoiceApprovalDraft, saveResult As SilaInvoiceEntrySaveResult, logContext As SilaAiLogContext)
+    Public Shared Sub WriteInvoiceApproved(draft As SilaInvoiceApprovalDraft, saveResult As VelratoInvoiceEntrySaveResult, logContext As SilaAiLogContext)
         If draft Is Nothing OrElse saveResult Is Nothing Then
             Exit Sub
         End If

@@ -161,7 +161,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
     Private Function GetAccountToken() As String
         Dim value = _accountTokenSource.GetAccountToken()
         If String.IsNullOrWhiteSpace(value) Then
-            Throw New SilaWhatsAppProviderException("WA_CREDENTIAL_UNAVAILABLE", "بيانات اعتماد حساب واتساب غير متاحة.", Nothing, Nothing, String.Empty)
+            Throw New VelratoWhatsAppProviderException("WA_CREDENTIAL_UNAVAILABLE", "بيانات اعتماد حساب واتساب غير متاحة.", Nothing, Nothing, String.Empty)
         End If
         Return value.Trim()
     End Function
@@ -172,7 +172,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
     ''' </summary>
     Private Shared Function RequireSessionKey(value As String) As String
         If String.IsNullOrWhiteSpace(value) Then
-            Throw New SilaWhatsAppProviderException("WA_CREDENTIAL_UNAVAILABLE", "بيانات اعتماد جلسة واتساب غير متاحة.", Nothing, Nothing, String.Empty)
+            Throw New VelratoWhatsAppProviderException("WA_CREDENTIAL_UNAVAILABLE", "بيانات اعتماد جلسة واتساب غير متاحة.", Nothing, Nothing, String.Empty)
         End If
         Return value.Trim()
     End Function
@@ -276,8 +276,8 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
         Return If(String.IsNullOrWhiteSpace(proxyUri.UserInfo), Nothing, proxyUri.UserInfo)
     End Function
 
-    Private Shared Function ToSessionDetails(data As JObject, Optional includeApiKey As Boolean = True) As SilaWhatsAppSessionDetails
-        Return New SilaWhatsAppSessionDetails With {
+    Private Shared Function ToSessionDetails(data As JObject, Optional includeApiKey As Boolean = True) As VelratoWhatsAppSessionDetails
+        Return New VelratoWhatsAppSessionDetails With {
             .SessionId = GetRequiredIdentifier(data, "id"),
             .Status = NormalizeStatus(GetRequiredString(data, "status")),
             .PhoneNumber = GetRequiredString(data, "phone_number"),
@@ -328,16 +328,16 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
     ''' One malformed entry fails the whole list, and the response must carry success true. Name and
     ''' phone number are cleaned here, while ToSessionDetails returns phone_number as received.
     ''' </summary>
-    Private Shared Function ParseRemoteSessionSummaries(body As String) As IList(Of SilaWhatsAppRemoteSessionSummary)
+    Private Shared Function ParseRemoteSessionSummaries(body As String) As IList(Of VelratoWhatsAppRemoteSessionSummary)
         Dim data = RequireSuccessfulRoot(body)
         Dim items = TryCast(data("data"), JArray)
         If items Is Nothing Then Throw New InvalidOperationException("Wasender response data is missing or invalid.")
 
-        Dim summaries As New List(Of SilaWhatsAppRemoteSessionSummary)()
+        Dim summaries As New List(Of VelratoWhatsAppRemoteSessionSummary)()
         For Each item As JToken In items
             Dim sessionItem = TryCast(item, JObject)
             If sessionItem Is Nothing Then Throw New InvalidOperationException("Wasender response session entry is invalid.")
-            summaries.Add(New SilaWhatsAppRemoteSessionSummary() With {
+            summaries.Add(New VelratoWhatsAppRemoteSessionSummary() With {
                 .SessionId = GetRequiredIdentifier(sessionItem, "id"),
                 .Name = GetRequiredString(sessionItem, "name").Trim(),
                 .PhoneNumber = SilaWhatsAppE164.Normalize(GetRequiredString(sessionItem, "phone_number")),
@@ -473,7 +473,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
                                                 body As String,
                                                 credential As String,
                                                 fallbackCode As String,
-                                                ParamArray additionalSecrets() As String) As SilaWhatsAppProviderException
+                                                ParamArray additionalSecrets() As String) As VelratoWhatsAppProviderException
         Dim code = fallbackCode
         Dim message = "تعذر تنفيذ عملية واتساب."
         Dim status As Integer? = Nothing
@@ -508,7 +508,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
         Dim detail = SafeDetail(body, detailSecrets.ToArray())
         ' The detail is never empty, because it falls back to the code.
         If String.IsNullOrWhiteSpace(detail) Then detail = code
-        Return New SilaWhatsAppProviderException(code, message, status, retryAfter, detail)
+        Return New VelratoWhatsAppProviderException(code, message, status, retryAfter, detail)
     End Function
 
     ''' <summary>
@@ -755,7 +755,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
                 EnsureNonSendSuccess(response, body, accountToken)
                 Return New SilaWhatsAppSessionStatusResult With {.Status = NormalizeStatus(GetRequiredString(GetDataObject(body), "status"))}
             End Using
-        Catch ex As SilaWhatsAppProviderException
+        Catch ex As VelratoWhatsAppProviderException
             ' Exceptions already built by EnsureNonSendSuccess pass through unchanged instead of
             ' being wrapped again.
             Throw
@@ -778,7 +778,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
                 Dim body = Await ReadResponseBodyAsync(response).ConfigureAwait(False)
                 EnsureNonSendSuccess(response, body, accountToken)
             End Using
-        Catch ex As SilaWhatsAppProviderException
+        Catch ex As VelratoWhatsAppProviderException
             Throw
         Catch ex As OperationCanceledException When cancellationToken.IsCancellationRequested
             Throw
@@ -838,7 +838,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
                 ' Requires success true and a boolean "exists" inside "data".
                 Return New SilaWhatsAppPhoneVerificationResult With {.Exists = GetRequiredBoolean(GetDataObjectRequiringSuccess(body), "exists")}
             End Using
-        Catch ex As SilaWhatsAppProviderException
+        Catch ex As VelratoWhatsAppProviderException
             Throw
         Catch ex As OperationCanceledException When cancellationToken.IsCancellationRequested
             Throw
@@ -847,7 +847,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
         End Try
     End Function
 
-    Public Async Function UpdateSessionAsync(sessionId As String, request As SilaWhatsAppSessionUpdateRequest, cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionDetails) Implements ISilaWhatsAppSessionAdministrationProvider.UpdateSessionAsync
+    Public Async Function UpdateSessionAsync(sessionId As String, request As SilaWhatsAppSessionUpdateRequest, cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionDetails) Implements ISilaWhatsAppSessionAdministrationProvider.UpdateSessionAsync
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
         Dim payload = CreateSessionUpdatePayload(request)
         ' Checked before the token is read, so an update with nothing to change makes no request.
@@ -862,7 +862,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
                 ' Update responses are parsed without api_key, so ApiKey stays Nothing.
                 Return ToSessionDetails(GetDataObjectRequiringSuccess(body), includeApiKey:=False)
             End Using
-        Catch ex As SilaWhatsAppProviderException
+        Catch ex As VelratoWhatsAppProviderException
             Throw
         Catch ex As OperationCanceledException When cancellationToken.IsCancellationRequested
             Throw
@@ -879,7 +879,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
                 EnsureNonSendSuccess(response, body, accountToken)
                 RequireSuccessfulRoot(body)
             End Using
-        Catch ex As SilaWhatsAppProviderException
+        Catch ex As VelratoWhatsAppProviderException
             Throw
         Catch ex As OperationCanceledException When cancellationToken.IsCancellationRequested
             Throw
@@ -901,7 +901,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
                     .Lid = If(GetString(data, "lid"), String.Empty)
                 }
             End Using
-        Catch ex As SilaWhatsAppProviderException
+        Catch ex As VelratoWhatsAppProviderException
             Throw
         Catch ex As OperationCanceledException When cancellationToken.IsCancellationRequested
             Throw
@@ -928,7 +928,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
                 EnsureNonSendSuccess(response, body, accountToken)
                 Return ParseSessionLogPage(GetDataObjectRequiringSuccess(body))
             End Using
-        Catch ex As SilaWhatsAppProviderException
+        Catch ex As VelratoWhatsAppProviderException
             Throw
         Catch ex As OperationCanceledException When cancellationToken.IsCancellationRequested
             Throw
@@ -946,7 +946,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
                 ' The new key is read from the root object, not from "data".
                 Return GetRequiredString(RequireSuccessfulRoot(body), "api_key")
             End Using
-        Catch ex As SilaWhatsAppProviderException
+        Catch ex As VelratoWhatsAppProviderException
             Throw
         Catch ex As OperationCanceledException When cancellationToken.IsCancellationRequested
             Throw
@@ -1074,7 +1074,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
 
 #Region "Methods for Session Operation"
 
-    Public Async Function CreateSessionAsync(request As SilaWhatsAppSessionCreateRequest, cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionDetails) Implements ISilaWhatsAppProvider.CreateSessionAsync
+    Public Async Function CreateSessionAsync(request As VelratoWhatsAppSessionCreateRequest, cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionDetails) Implements ISilaWhatsAppProvider.CreateSessionAsync
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
         If String.IsNullOrWhiteSpace(request.Name) Then Throw New ArgumentException("Session name is required.", NameOf(request))
 
@@ -1091,14 +1091,14 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
                 EnsureNonSendSuccess(response, body, accountToken)
                 ' The create response must include api_key, read from "data".
                 Dim data = GetDataObject(body)
-                Return New SilaWhatsAppSessionDetails() With {
+                Return New VelratoWhatsAppSessionDetails() With {
                     .SessionId = GetRequiredIdentifier(data, "id"),
                     .Status = NormalizeStatus(GetRequiredString(data, "status")),
                     .PhoneNumber = GetRequiredString(data, "phone_number"),
                     .ApiKey = GetRequiredString(data, "api_key")
                 }
             End Using
-        Catch ex As SilaWhatsAppProviderException
+        Catch ex As VelratoWhatsAppProviderException
             Throw
         Catch ex As OperationCanceledException When cancellationToken.IsCancellationRequested
             Throw
@@ -1107,7 +1107,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
         End Try
     End Function
 
-    Public Async Function ListRemoteSessionsAsync(cancellationToken As CancellationToken) As Task(Of IList(Of SilaWhatsAppRemoteSessionSummary)) Implements ISilaWhatsAppRemoteSessionDiscoveryProvider.ListRemoteSessionsAsync
+    Public Async Function ListRemoteSessionsAsync(cancellationToken As CancellationToken) As Task(Of IList(Of VelratoWhatsAppRemoteSessionSummary)) Implements ISilaWhatsAppRemoteSessionDiscoveryProvider.ListRemoteSessionsAsync
         Dim accountToken = GetAccountToken()
         Try
             Using response = Await SendAsync(HttpMethod.Get, "api/whatsapp-sessions", Nothing, accountToken, cancellationToken).ConfigureAwait(False)
@@ -1115,7 +1115,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
                 EnsureNonSendSuccess(response, body, accountToken)
                 Return ParseRemoteSessionSummaries(body)
             End Using
-        Catch ex As SilaWhatsAppProviderException
+        Catch ex As VelratoWhatsAppProviderException
             Throw
         Catch ex As OperationCanceledException When cancellationToken.IsCancellationRequested
             Throw
@@ -1132,7 +1132,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
                 EnsureNonSendSuccess(response, body, accountToken)
                 Return New SilaWhatsAppSessionConnectResult With {.Status = NormalizeStatus(GetRequiredString(GetDataObject(body), "status"))}
             End Using
-        Catch ex As SilaWhatsAppProviderException
+        Catch ex As VelratoWhatsAppProviderException
             Throw
         Catch ex As OperationCanceledException When cancellationToken.IsCancellationRequested
             Throw
@@ -1149,7 +1149,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
                 EnsureNonSendSuccess(response, body, accountToken)
                 Return New SilaWhatsAppQrCodeResult With {.QrPayload = GetRequiredString(GetDataObject(body), "qrCode")}
             End Using
-        Catch ex As SilaWhatsAppProviderException
+        Catch ex As VelratoWhatsAppProviderException
             Throw
         Catch ex As OperationCanceledException When cancellationToken.IsCancellationRequested
             Throw
@@ -1168,7 +1168,7 @@ Public NotInheritable Class SilaWasenderWhatsAppProvider
                 ' wrapper checked.
                 Return New SilaWhatsAppSessionStatusResult With {.Status = NormalizeStatus(GetRequiredString(ParseObject(body), "status"))}
             End Using
-        Catch ex As SilaWhatsAppProviderException
+        Catch ex As VelratoWhatsAppProviderException
             Throw
         Catch ex As OperationCanceledException When cancellationToken.IsCancellationRequested
             Throw

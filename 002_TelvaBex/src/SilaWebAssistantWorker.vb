@@ -102,9 +102,9 @@ Public NotInheritable Class SilaWebAssistantWorker
     End Function
 
     '''' حصة سيلا ويب المحسوبة في آخر تدقيق، تُكتب مع النبض إلى Settings
-    Public Shared Property LastQuota As SilaAiQuotaSnapshot
+    Public Shared Property LastQuota As VelratoAiQuotaSnapshot
 
-    Friend Shared Sub WriteQuotaSnapshot(c As SqlConnection, snapshot As SilaAiQuotaSnapshot)
+    Friend Shared Sub WriteQuotaSnapshot(c As SqlConnection, snapshot As VelratoAiQuotaSnapshot)
         If snapshot Is Nothing Then Return
         ' يُتجاهل الخطأ؛ أعمدة الحصة قد لا تكون منشأة بعد على قاعدة الشركة
         Try

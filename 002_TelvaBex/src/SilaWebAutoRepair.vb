@@ -371,8 +371,8 @@ Public NotInheritable Class SilaWebAutoRepair
                                           ByVal companyName As String,
                                           ByVal confirmRestart As Func(Of Integer, Boolean),
                                           ByVal progress As Action(Of String),
-                                          Optional ByVal allowElevation As Boolean = True) As SilaWebRepairReport
-        Dim report = New SilaWebRepairReport()
+                                          Optional ByVal allowElevation As Boolean = True) As VelratoWebRepairReport
+        Dim report = New VelratoWebRepairReport()
         Dim publish = Sub()
                           If progress IsNot Nothing Then progress(report.SummaryLine())
                       End Sub

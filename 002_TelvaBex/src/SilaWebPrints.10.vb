@@ -2,7 +2,7 @@ Imports Newtonsoft.Json.Linq
 Partial Public NotInheritable Class SilaWebPrints
 
     Private Shared Function ReadCapturedFinalCatalog(
-            context As SilaReportStudioContext,
+            context As VelratoReportStudioContext,
             key As String, result As ReportResult) As DataTable
         ' final_trading reads the final_trading_account selection. Other keys are passed
         ' through unchanged.
@@ -164,13 +164,13 @@ Partial Public NotInheritable Class SilaWebPrints
             cs As String, key As String, shown As Dictionary(Of String, Object), user As PrintUser) As ReportResult
         ' An empty session id is rejected before any context is captured.
         If user Is Nothing OrElse user.SessionID = Guid.Empty Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "")
-        Dim context = SilaReportStudioContext.CaptureWeb(cs, user.SessionID)
+        Dim context = VelratoReportStudioContext.CaptureWeb(cs, user.SessionID)
         ' The captured session must belong to the same user as the print request.
         If context.Actor <> user.Web.UserNo Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
         Return LoadStudioNativeStatement(context, key, JObject.FromObject(shown))
     End Function
 
-    Friend Shared Function StudioNativeStatementEntries(context As SilaReportStudioContext) As JArray
+    Friend Shared Function StudioNativeStatementEntries(context As VelratoReportStudioContext) As JArray
         Dim entries As New JArray()
         SilaReportStudioService.DemandCurrentAuthority(context)
         Using SilaReportStudioService.EnterActor(context)

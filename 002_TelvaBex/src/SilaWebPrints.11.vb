@@ -4,7 +4,7 @@ Imports System.Globalization
 Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaWebPrints
-    Friend Shared Function LoadStudioNativeStatement(context As SilaReportStudioContext, key As String, args As JObject) As ReportResult
+    Friend Shared Function LoadStudioNativeStatement(context As VelratoReportStudioContext, key As String, args As JObject) As ReportResult
         Dim def = NativeStatementEntry(key)
         args = If(args, New JObject())
         Dim keys = CType(def("params"), JArray).OfType(Of JObject)().Select(Function(p) CStr(p("key"))).ToArray()

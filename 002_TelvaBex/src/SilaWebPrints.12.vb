@@ -69,7 +69,7 @@ Partial Public NotInheritable Class SilaWebPrints
             ' is used only when the ancestor lookup yields NULL.
             mainAccount = "COALESCE(" & SilaSubLedgerDisplay.ControlAncestorNameSql("q.TreeID") & "," & mainAccount & ")"
         End If
-        Dim format As SilaNumberFormat.Snapshot
+        Dim format As VelratoNumberFormat.Snapshot
         Dim debit As Decimal
         Dim credit As Decimal
         Dim amountLine As String
@@ -106,7 +106,7 @@ Partial Public NotInheritable Class SilaWebPrints
         End Using
         ' Number settings are read after the data connection closes. Unreadable settings reject
         ' the print rather than fall back silently.
-        format = SilaNumberFormat.Capture(cs)
+        format = VelratoNumberFormat.Capture(cs)
         If Not format.IsReadable Then Throw New SilaWebRejection("WEB_PRINT_SETTINGS_MISSING", "")
         ' Totals add the system-currency amounts (ma/da), not the per-line currency amounts, so
         ' mixed currencies add up in one unit.
@@ -148,7 +148,7 @@ Partial Public NotInheritable Class SilaWebPrints
         ' back as NULL, so they never reach the table even though the columns exist.
         Dim showCost As Boolean = user.Web.Can("sales.showprice.access") AndAlso SilaPermissionEvaluator.EvaluateLegacyPermissionFor(user.Web.Subject, "BarMojmalDakhl", False).ExecuteAllowed
         Dim columns As List(Of String)
-        Dim format As SilaNumberFormat.Snapshot
+        Dim format As VelratoNumberFormat.Snapshot
         Using connection As SqlConnection = OpenFinancialPrintConnection(cs, user)
             Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
                 Dim heads = SilaStoreRepository.Table(connection, transaction, "SELECT * FROM sila_web.v1_count_sessions WHERE SheetID=@s AND SessionID=@id", New Object() {"@s", sheet, "@id", document})
@@ -187,14 +187,14 @@ Partial Public NotInheritable Class SilaWebPrints
         End If
         columns.Add("CountDate|تاريخ العد|125")
         columns.Add("Note|ملاحظة|160")
-        format = SilaNumberFormat.Capture(cs)
+        format = VelratoNumberFormat.Capture(cs)
         If Not format.IsReadable Then Throw New SilaWebRejection("WEB_PRINT_SETTINGS_MISSING", "")
         ' The session is marked pending for any status other than "Approved". The empty footer and
         ' signature skip those print areas.
         Return ExportDocumentGrid(master, columns.ToArray(), format, Txt(head, "SheetName") & " — بنود العد المحفوظة رقم " & document.ToString(CultureInfo.InvariantCulture) & vbLf & Txt(head, "StoreName"), "", "", Txt(head, "SessionStatus") <> "Approved", False)
     End Function
 
-    Private Shared Function ExportDocumentGrid(ByVal data As DataTable, ByVal columns As String(), ByVal formats As SilaNumberFormat.Snapshot, ByVal title As String, ByVal footer As String, ByVal signature As String, ByVal pending As Boolean, ByVal journal As Boolean) As Byte()
+    Private Shared Function ExportDocumentGrid(ByVal data As DataTable, ByVal columns As String(), ByVal formats As VelratoNumberFormat.Snapshot, ByVal title As String, ByVal footer As String, ByVal signature As String, ByVal pending As Boolean, ByVal journal As Boolean) As Byte()
         Using printer As New PrintingSystem()
             Using grid As New GridControl()
                 Dim view As New GridView(grid)
@@ -396,7 +396,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Public NativeStatement As SilaWebNativeStatement
         Public NativeSourceRows As DataTable
         Public NativeAccount As SilaAccountBalanceReportResult
-        Public NativeCatalogContext As SilaReportStudioContext
+        Public NativeCatalogContext As VelratoReportStudioContext
     End Class
 
 End Class

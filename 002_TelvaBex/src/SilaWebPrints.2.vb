@@ -12,7 +12,7 @@ Partial Public NotInheritable Class SilaWebPrints
     ''' Builds the trial balance or a fixed-asset report from the native source. Authority is
     ''' demanded both before and after the read, and all data comes from one serializable snapshot.
     ''' </summary>
-    Private Shared Function LoadNativeFinancialCore(context As SilaReportStudioContext, key As String, args As JObject,
+    Private Shared Function LoadNativeFinancialCore(context As VelratoReportStudioContext, key As String, args As JObject,
                                                     catalogMode As Boolean) As ReportResult
         SilaReportStudioService.DemandCurrentAuthority(context)
         If Not IsStudioNativeFinancialKey(key) Then Throw New ArgumentException("المصدر الأصيل غير صالح.")
@@ -148,7 +148,7 @@ Partial Public NotInheritable Class SilaWebPrints
     ''' Lists only the comparison reports this user may run. Each entry needs report, cost or amount
     ''' permissions, and the inventory one also needs the Inventory module.
     ''' </summary>
-    Friend Shared Function StudioComparisonEntries(context As SilaReportStudioContext) As JArray
+    Friend Shared Function StudioComparisonEntries(context As VelratoReportStudioContext) As JArray
         SilaReportStudioService.Demand(context)
         Dim result As New JArray()
         Using SilaReportStudioService.EnterActor(context)
@@ -190,7 +190,7 @@ Partial Public NotInheritable Class SilaWebPrints
         }
     End Function
 
-    Friend Shared Function LoadStudioComparison(context As SilaReportStudioContext, key As String, args As JObject,
+    Friend Shared Function LoadStudioComparison(context As VelratoReportStudioContext, key As String, args As JObject,
                                                 Optional cancellation As CancellationToken = Nothing) As ReportResult
         SilaReportStudioService.Demand(context)
         ' The entry is looked up through the permission-filtered list, so a key the user may not
@@ -233,7 +233,7 @@ Partial Public NotInheritable Class SilaWebPrints
     ''' Builds the desktop catalog from balance, financial, statement and comparison entries. Each
     ''' group is filtered by its own permissions.
     ''' </summary>
-    Friend Shared Function StudioNativeCatalog(context As SilaReportStudioContext) As JArray
+    Friend Shared Function StudioNativeCatalog(context As VelratoReportStudioContext) As JArray
         SilaReportStudioService.Demand(context)
         ' The catalog applies only to the desktop context; web contexts are rejected.
         If context.IsWeb Then Throw New ArgumentException("يلزم سياق سطح المكتب الأصلي.")

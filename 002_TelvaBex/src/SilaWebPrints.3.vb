@@ -65,7 +65,7 @@ Partial Public NotInheritable Class SilaWebPrints
     ''' Only the two balance keys fall through to the code below.
     ''' </summary>
     Friend Shared Function LoadStudioNativeReport(
-        context As SilaReportStudioContext,
+        context As VelratoReportStudioContext,
         key As String,
         args As JObject) As ReportResult
         SilaReportStudioService.Demand(context)
@@ -311,7 +311,7 @@ Partial Public NotInheritable Class SilaWebPrints
     ''' This path is desktop only. Permission is checked both before and after rendering.
     ''' </summary>
     Friend Shared Function RenderStudioNativeTemplate(
-        context As SilaReportStudioContext,
+        context As VelratoReportStudioContext,
         family As String,
         sheet As Long,
         document As Long,

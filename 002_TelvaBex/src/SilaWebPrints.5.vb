@@ -13,7 +13,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim sheetId = CLng(Num(sheet, "SheetID"))
         If resturant AndAlso Num(user.Security, "AllowPrintFatora") <> 1 Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
         Dim report = New RptFatoraReceipt
-        Dim captured = SilaNumberFormat.Capture(cs)
+        Dim captured = VelratoNumberFormat.Capture(cs)
         ApplyStoredLayout(cs, report, "RptFatoraReceipt", sheetId)
         If Num(user.Prog, "HideFatoraQR") = 1 Then
             Dim BarBand = report.Bands(DevExpress.XtraReports.UI.BandKind.PageHeader)
@@ -81,7 +81,7 @@ Partial Public NotInheritable Class SilaWebPrints
         DemandPrint(user, SilaPermissionCatalog.ReceiptPermissionKey(formType, "Print"))
         If formType = 19 OrElse formType = 20 Then Return RenderCurrencyEsal(cs, user, sheet, formType, sheetId, documentId, paper, beforeExport)
         Dim report = New RptEsal
-        Dim captured = SilaNumberFormat.Capture(cs)
+        Dim captured = VelratoNumberFormat.Capture(cs)
         ApplyStoredLayout(cs, report, "RptEsal", sheetId)
         Dim reportData = Table(cs, "SELECT (SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_ma) AS TreeName_ma, " &
             "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_da) AS TreeName_da, " &
@@ -123,7 +123,7 @@ Partial Public NotInheritable Class SilaWebPrints
 
     Private Shared Function RenderCurrencyEsal(cs As String, user As PrintUser, sheet As DataRow, formType As Long, sheetId As Long, documentId As Long, ByRef paper As String, Optional beforeExport As Action(Of XtraReport) = Nothing) As Byte()
         Dim report = New RptEsal
-        Dim captured = SilaNumberFormat.Capture(cs)
+        Dim captured = VelratoNumberFormat.Capture(cs)
         ApplyStoredLayout(cs, report, "RptEsal", sheetId)
         Dim reportData = Table(cs, "SELECT (SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_ma) AS TreeName_ma, " &
             "(SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=a.TreeID_da) AS TreeName_da, " &
@@ -227,7 +227,7 @@ Partial Public NotInheritable Class SilaWebPrints
             fromDate As Date, toDate As Date, before As Decimal, between As Decimal, final As Decimal,
             accountId As Long, title As String, headerNote As String,
             Optional currencyTotals As DataTable = Nothing, Optional currencyName As String = "") As Byte()
-        Dim captured = SilaNumberFormat.Capture(cs)
+        Dim captured = VelratoNumberFormat.Capture(cs)
         Dim report = New RptTreeHaraka
         ApplyStoredLayout(cs, report, "RptTreeHaraka", 0L)
         report.DataSource = rows

@@ -401,13 +401,13 @@ Partial Public NotInheritable Class SilaWebPrints
         Return values
     End Function
 
-    Private Shared Function NumberAmountInWords(formats As SilaNumberFormat.Snapshot, amount As Decimal, currency As String) As String
+    Private Shared Function NumberAmountInWords(formats As VelratoNumberFormat.Snapshot, amount As Decimal, currency As String) As String
         Return SilaNumberDisplayHooks.AmountWords(formats, amount, currency, "جزء", Function(value, name, part) AmountInWords(value, name))
     End Function
 
     ' Binds the tenant number format and amount words to the report, then
     ' exports it as PDF.
-    Private Shared Function ExportNumberPdf(report As XtraReport, formats As SilaNumberFormat.Snapshot, Optional raw As IDictionary(Of String, Decimal) = Nothing, Optional literals As IEnumerable(Of String) = Nothing) As Byte()
+    Private Shared Function ExportNumberPdf(report As XtraReport, formats As VelratoNumberFormat.Snapshot, Optional raw As IDictionary(Of String, Decimal) = Nothing, Optional literals As IEnumerable(Of String) = Nothing) As Byte()
         SilaNumberDisplayHooks.BindOutput(report, New SilaNumberDisplayHooks.OutputContext(formats, raw, literals))
         Return ExportPdf(report)
     End Function

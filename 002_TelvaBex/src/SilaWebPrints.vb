@@ -84,7 +84,7 @@ Partial Public NotInheritable Class SilaWebPrints
     ''' DemandCurrentAuthority runs before and after the build, so a change of authority during the
     ''' build is still caught. A user who may not view amounts gets an empty array, not an error.
     ''' </summary>
-    Friend Shared Function StudioNativeFinancialEntries(context As SilaReportStudioContext) As JArray
+    Friend Shared Function StudioNativeFinancialEntries(context As VelratoReportStudioContext) As JArray
         SilaReportStudioService.DemandCurrentAuthority(context)
         Dim result As New JArray()
         Using SilaReportStudioService.EnterActor(context)
@@ -243,7 +243,7 @@ Partial Public NotInheritable Class SilaWebPrints
         End Select
     End Function
 
-    Friend Shared Function LoadStudioNativeFinancialReport(context As SilaReportStudioContext, key As String,
+    Friend Shared Function LoadStudioNativeFinancialReport(context As VelratoReportStudioContext, key As String,
                                                            args As JObject) As ReportResult
         Return LoadNativeFinancialCore(context, key, args, False)
     End Function

@@ -297,10 +297,10 @@ Partial Public NotInheritable Class SilaWebRequests
     ''' Inserts free gift lines after qualifying new lines and returns the lines it added.
     ''' </summary>
     Private Shared Function AddWebGiftLines(c As SqlConnection, tx As SqlTransaction, user As WebUser,
-                                            kind As Integer, sh As DataRow, draft As SilaInvoiceEntryDraft,
+                                            kind As Integer, sh As DataRow, draft As VelratoInvoiceEntryDraft,
                                             nativeIds As List(Of Long), store As Integer,
-                                            newDocument As Boolean, identityEdit As Boolean) As HashSet(Of SilaInvoiceEntryLineDraft)
-        Dim addedLines As New HashSet(Of SilaInvoiceEntryLineDraft)
+                                            newDocument As Boolean, identityEdit As Boolean) As HashSet(Of VelratoInvoiceEntryLineDraft)
+        Dim addedLines As New HashSet(Of VelratoInvoiceEntryLineDraft)
         If kind <> 1 AndAlso kind <> 5 Then Return addedLines
         If Not (newDocument OrElse identityEdit) OrElse
            NumberOf(ProgRow(c, tx, user), "AllowGift") <> 1 OrElse
@@ -328,7 +328,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     ' Whole multiples only: quantity 25, threshold 10, gift quantity 2 gives 4.
                     Dim gift = (lineKmia \ threshold) * giftQty
                     If gift <= 0 OrElse Not limitedStock AndAlso Convert.ToString(r("ItemType"), Globalization.CultureInfo.InvariantCulture) <> "1" AndAlso CDec(r("StoreMelsavel")) < gift Then Continue For
-                    Dim giftLine As New SilaInvoiceEntryLineDraft With {
+                    Dim giftLine As New VelratoInvoiceEntryLineDraft With {
                         .ItemId = CInt(r("ItemIDGift")),
                         .ItemName = Convert.ToString(r("ItemName"), Globalization.CultureInfo.InvariantCulture),
                         .UnitID = CInt(r("UnitID")),

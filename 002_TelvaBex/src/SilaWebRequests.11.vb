@@ -93,7 +93,7 @@ Partial Public NotInheritable Class SilaWebRequests
                         Throw New SilaWebRejection("WEB_ID_INVALID", prefix & "currency_id")
                     rate = Convert.ToDecimal(catalog, CultureInfo.InvariantCulture)
                 End If
-                expenses.Lines.Add(New SilaInvoiceExpenseLine With {
+                expenses.Lines.Add(New VelratoInvoiceExpenseLine With {
                     .ExpenseID = expenseId,
                     .TreeID = Id(row, "account_id", prefix & "account_id", True),
                     .CurrID = currencyId,
@@ -169,7 +169,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ByVal c As SqlConnection,
         ByVal tx As SqlTransaction,
         ByVal maintenance As WebMaintenance,
-        ByVal draft As SilaInvoiceEntryDraft,
+        ByVal draft As VelratoInvoiceEntryDraft,
         ByVal nativeIds As IList(Of Long))
 
         ' An empty customer name counts as Nothing here, so no repair data is applied.
@@ -197,7 +197,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ByVal tx As SqlTransaction,
         ByVal user As WebUser,
         ByVal sh As DataRow,
-        ByVal saved As SilaInvoiceEntrySaveResult,
+        ByVal saved As VelratoInvoiceEntrySaveResult,
         ByVal maintenance As WebMaintenance)
 
         If maintenance Is Nothing OrElse maintenance.CustomerName = Nothing Then Return

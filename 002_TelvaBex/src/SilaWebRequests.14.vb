@@ -94,7 +94,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim marble As JObject = ReadDesktopMarble(body, kind)
         ' Marble data always holds the document unposted.
         If marble IsNot Nothing Then prepared.Post = False
-        Dim result As SilaInvoiceEntrySaveResult = SilaInvoiceEntryService.SaveWebInvoice(
+        Dim result As VelratoInvoiceEntrySaveResult = SilaInvoiceEntryService.SaveWebInvoice(
             c, tx, prepared.Draft, CInt(user.UserNo), prepared.Post, shift, prepared.CashBox,
             prepared.CreditSale, prepared.CardTreeID, prepared.CardAmount, header.Columns, prepared.Expenses, effectiveDate,
             desktopBranch?.RepRows, desktopBranch?.Asserted)

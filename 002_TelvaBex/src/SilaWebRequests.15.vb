@@ -170,7 +170,7 @@ Partial Public NotInheritable Class SilaWebRequests
     '--- تسجيل كل رقم تسلسلي مُضاف إلى الفاتورة في `TblUserHitory`، إن وُجد الجدول.
     Private Shared Sub WriteSerialHistory(ByVal c As SqlConnection, ByVal tx As SqlTransaction,
             ByVal user As WebUser, ByVal prepared As PreparedInvoice,
-            ByVal saved As SilaInvoiceEntrySaveResult)
+            ByVal saved As VelratoInvoiceEntrySaveResult)
         ' The table-existence query runs only when at least one line carries serials. OBJECT_ID
         ' yields NULL when the table is absent, and then nothing is written.
         If prepared.Draft.Items.Any(Function(l) l.Serials IsNot Nothing AndAlso
@@ -180,7 +180,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' One timestamp is taken for the whole invoice, so all its serial rows share the same
             ' date and time.
             Dim now As DateTime = Date.Now
-            For Each hitoryLine As SilaInvoiceEntryLineDraft In prepared.Draft.Items
+            For Each hitoryLine As VelratoInvoiceEntryLineDraft In prepared.Draft.Items
                 If hitoryLine.Serials Is Nothing Then Continue For
                 For Each serialNumber As String In hitoryLine.Serials
                     ' Commas and apostrophes are stripped from the entire text, serial and sheet
@@ -226,14 +226,14 @@ Partial Public NotInheritable Class SilaWebRequests
         ' times base quantity, so a cost of 2.5 on 4 base units adds 10.
         If prepared.Post AndAlso invoiceType = 1 Then
             DemandInvoiceBudget(c, tx, user, dims,
-                prepared.Draft.Items.Sum(Function(l As SilaInvoiceEntryLineDraft) l.ItemCost * l.Kmia),
+                prepared.Draft.Items.Sum(Function(l As VelratoInvoiceEntryLineDraft) l.ItemCost * l.Kmia),
                 0, 0, "project_item_id")
         End If
         Dim shift As Long = OpenShift(c, tx, user, Nothing)
         ' Only the database work is rolled back. The prepared draft stays in memory and feeds the
         ' response built below.
         tx.Rollback("SilaPosPreview")
-        Dim dft As SilaInvoiceEntryDraft = prepared.Draft
+        Dim dft As VelratoInvoiceEntryDraft = prepared.Draft
         ' An account of zero or less is treated as a guest when computing the header amounts.
         Dim guest As Boolean = dft.AccountId <= 0
         Dim amounts As SilaInvoiceEntryService.WebInvoiceAmounts = SilaInvoiceEntryService.WebInvoiceHeaderAmounts(dft, guest, prepared.CardAmount)
@@ -246,7 +246,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                       payment("mode").Type = JTokenType.String, CStr(payment("mode")), "credit")
         Dim lines As New JArray()
         Dim index As Integer = 0
-        For Each previewLine As SilaInvoiceEntryLineDraft In dft.Items
+        For Each previewLine As VelratoInvoiceEntryLineDraft In dft.Items
             ' Quantities drop trailing zeros, so 2.50 becomes "2.5". A null price is shown as
             ' "0.000", and a missing expiry is JSON null.
             lines.Add(New JObject(

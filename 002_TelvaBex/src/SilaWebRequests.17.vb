@@ -235,7 +235,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
         ' Native line ids are passed on only on the intent path. Otherwise Nothing is passed.
         Dim keep As System.Collections.Generic.List(Of Long) = If(entryIntent.HasValue, prepared.NativeIds, Nothing)
-        Dim saved As SilaInvoiceEntrySaveResult = SilaInvoiceEntryService.ReplaceWebInvoice(c, tx, target.SheetID, target.DocumentID, prepared.Draft,
+        Dim saved As VelratoInvoiceEntrySaveResult = SilaInvoiceEntryService.ReplaceWebInvoice(c, tx, target.SheetID, target.DocumentID, prepared.Draft,
                                                           CInt(user.UserNo), applyPosted, prepared.CashBox,
                                                           prepared.CreditSale, prepared.CardTreeID,
                                                           prepared.CardAmount, hdr.Columns, keep,
@@ -412,7 +412,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' overwritten.
             SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET ShiftID=@sh WHERE FatoraID=@d AND DocumentType=@s AND ISNULL(ShiftID,0)=0", "@sh", shiftApprove, "@d", target.DocumentID, "@s", target.SheetID)
         End If
-        Dim saved As SilaInvoiceEntrySaveResult = SilaInvoiceEntryService.ApproveWebInvoice(c, tx, target.SheetID, target.DocumentID, CInt(user.UserNo))
+        Dim saved As VelratoInvoiceEntrySaveResult = SilaInvoiceEntryService.ApproveWebInvoice(c, tx, target.SheetID, target.DocumentID, CInt(user.UserNo))
         TagInvoice(c, tx, target.SheetID, target.DocumentID, approveDims, False)
         ' قصاقيص من الويب: الفاتورة مرحَّلة والاستحقاق يُرحَّل معها
         If IsMarbleInvoice(target) Then SyncWebMarbleAccrual(c, tx, user, target)

@@ -20,7 +20,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblTree t WHERE t.TreeID=@a AND ISNULL(t.Del,0)=0 AND ISNULL(t.HideTree,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)=0)", "@a", account)) <> 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", field)
     End Sub
 
-    Private Shared Sub RequireStock(c As SqlConnection, tx As SqlTransaction, user As WebUser, sh As DataRow, draft As SilaInvoiceEntryDraft, store As Integer, Optional review As List(Of SilaWebRejection) = Nothing)
+    Private Shared Sub RequireStock(c As SqlConnection, tx As SqlTransaction, user As WebUser, sh As DataRow, draft As VelratoInvoiceEntryDraft, store As Integer, Optional review As List(Of SilaWebRejection) = Nothing)
 
         ' Any one of three switches skips the whole check: the sheet flag, the user permission, or
         ' a default-group settings row (ProgGroupNo 0 or null) with the flag set.

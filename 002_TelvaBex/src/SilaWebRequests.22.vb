@@ -11,8 +11,8 @@ Partial Public NotInheritable Class SilaWebRequests
     ' === This reads the additional item units listed after the top-level item fields.
     Private Shared Function CardUnits(c As SqlConnection, tx As SqlTransaction, user As WebUser, body As JObject, name As String,
                                       seen As HashSet(Of String), unitNames As HashSet(Of String),
-                                      Optional lineIds As List(Of String) = Nothing) As List(Of SilaItemUnitRequest)
-        Dim result As New List(Of SilaItemUnitRequest)
+                                      Optional lineIds As List(Of String) = Nothing) As List(Of VelratoItemUnitRequest)
+        Dim result As New List(Of VelratoItemUnitRequest)
         Dim token As JToken = body(name)
         If token Is Nothing OrElse token.Type = JTokenType.Null Then Return result
         Dim parent As JArray = TryCast(token, JArray)
@@ -49,7 +49,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' checked against those as well. ImportMaxColumns (100) is reused here as the barcode
             ' length limit.
             Dim barcode As String = CardBarcode(c, tx, Text(element, "barcode", ImportMaxColumns, prefix & "barcode"), prefix & "barcode", seen)
-            result.Add(New SilaItemUnitRequest() With {
+            result.Add(New VelratoItemUnitRequest() With {
                 .UnitName = unitName,
                 .UnitKmia = factor,
                 .UnitSar = price,
@@ -70,7 +70,7 @@ Partial Public NotInheritable Class SilaWebRequests
     End Sub
 
     ' === This is the creation-result reason to web rejection mapping beyond card writes.
-    Private Shared Function ItemFailure(result As SilaItemCreationResult) As SilaWebRejection
+    Private Shared Function ItemFailure(result As VelratoItemCreationResult) As SilaWebRejection
         ' A null MessageCode falls through to the generic WEB_ITEM_SAVE_FAILED with an empty
         ' field.
         Select Case If(result.MessageCode, "")
@@ -154,7 +154,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim barcodes As List(Of String) = CardBarcodes(c, tx, body, "barcodes", seen)
         Dim unitNames As New HashSet(Of String)(StringComparer.CurrentCultureIgnoreCase) From {unitName}
         Dim unitLineIds As List(Of String) = If(offline IsNot Nothing, New List(Of String)(), Nothing)
-        Dim units As List(Of SilaItemUnitRequest) = CardUnits(c, tx, user, body, "units", seen, unitNames, unitLineIds)
+        Dim units As List(Of VelratoItemUnitRequest) = CardUnits(c, tx, user, body, "units", seen, unitNames, unitLineIds)
         If offline IsNot Nothing Then
             ' This either returns a matching item or throws WEB_ITEM_NAME_TAKEN. It returns
             ' Nothing only when no item has this name.
@@ -187,7 +187,7 @@ Partial Public NotInheritable Class SilaWebRequests
            SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) 1 FROM dbo.TblItem WHERE ItemCode=@k", "@k", code) IsNot Nothing Then
             code = "" : replacedCode = True
         End If
-        Dim request0 As New SilaItemCreationRequest() With {.ItemName = name, .ItemCode = code}
+        Dim request0 As New VelratoItemCreationRequest() With {.ItemName = name, .ItemCode = code}
         request0.ItemCategoryID = If(category > 0, CType(category, Long?), Nothing)
         request0.UnitName = unitName
         ' The first barcode goes with the default unit and the rest are added as extra barcodes.
@@ -215,7 +215,7 @@ Partial Public NotInheritable Class SilaWebRequests
             .Item("HideItem") = 0
         End With
         ' === This delegates all accepted item defaults to the normal item-card lifecycle.
-        Dim created As SilaItemCreationResult = SilaItemCreationService.CreateItemWithinTransaction(request0, c, tx)
+        Dim created As VelratoItemCreationResult = SilaItemCreationService.CreateItemWithinTransaction(request0, c, tx)
         If Not created.IsSuccess Then Throw ItemFailure(created)
         ' Slabs need the new ItemID, so they are applied only after creation succeeds, still
         ' inside the same transaction.
@@ -241,7 +241,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
     ' === This reads the default unit and requested unit map needed by the offline item reply id table.
     Private Shared Function ItemCardIds(c As SqlConnection, tx As SqlTransaction, itemId As Long,
-                                        units As List(Of SilaItemUnitRequest), unitLineIds As List(Of String)) As JObject
+                                        units As List(Of VelratoItemUnitRequest), unitLineIds As List(Of String)) As JObject
         Dim unitsTable As DataTable = SilaStoreRepository.Table(c, tx,
             "SELECT UnitID,LTRIM(RTRIM(ISNULL(UnitName,N''))) UnitName,ISNULL(UnitDefult,0) UnitDefult " &
             "FROM dbo.TblUnity WHERE ItemID=@i ORDER BY UnitID", "@i", itemId)
@@ -278,7 +278,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
     ' === This finds an existing item with the same name, category and units for an offline request.
     Private Shared Function ExistingOfflineItem(c As SqlConnection, tx As SqlTransaction, user As WebUser, name As String, category As Integer,
-                                                unitName As String, units As List(Of SilaItemUnitRequest),
+                                                unitName As String, units As List(Of VelratoItemUnitRequest),
                                                 unitLineIds As List(Of String)) As Tuple(Of Long, JObject)
         ' UPDLOCK with HOLDLOCK keeps the range locked until the transaction ends. A concurrent
         ' request for the same name waits, so it cannot also miss and create a duplicate.

@@ -33,8 +33,8 @@ Partial Public NotInheritable Class SilaWebRequests
         ' The shared category service owns name uniqueness and parent validation; its
         ' typed results are mapped to web rejections below. A duplicate name is reused
         ' only when the matching row is active and not deleted.
-        Dim r As SilaItemMasterSaveResult =
-            SilaItemMasterDataService.SaveCategoryWithinTransaction(New SilaItemCategoryLookup With {
+        Dim r As VelratoItemMasterSaveResult =
+            SilaItemMasterDataService.SaveCategoryWithinTransaction(New VelratoItemCategoryLookup With {
                 .CategoryID = 0L, .CategoryCode = "", .CategoryName = name, .ParentCategoryID = parentId,
                 .SortOrder = 0, .IsActive = True, .TalabyaPrinter = "", .BarPrinter = ""},
                 c, tx, user.UserNo)

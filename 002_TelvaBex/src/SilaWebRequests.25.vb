@@ -329,7 +329,7 @@ Partial Public NotInheritable Class SilaWebRequests
         RequireCostCenter(c, tx, user, shMaCcId <= 0 OrElse Not (shDaCcId > 0), "sheet_id")
         RequireAccountNature(c, tx, user, toAccount, "to_account_id", fromAccount, "from_account_id", Nothing)
         ' الشاشة الأصلية (قيد ورقة حركة نقدية): ID ماخذ = الخزينة، ID معطي = الحساب.
-        Dim transfer As New SilaReceiptEntryDraft With {.SheetId = feedSheetID, .SheetName = CStr(sh("SheetName")), .SheetTblNoName = Convert.ToString(sh("TblNoName")), .FormTypeNumber = 12, .DebitAccountId = toAccount, .CreditAccountId = fromAccount, .Amount = transferAmount, .Discount = 0D, .CurrID = currencyId, .CurrSarf = transferRate, .CostCenterId = shMaCcId, .DebitCostCenterId = shMaCcId, .CreditCostCenterId = shDaCcId, .Note = Text(body, "note", 500, "note")}
+        Dim transfer As New VelratoReceiptEntryDraft With {.SheetId = feedSheetID, .SheetName = CStr(sh("SheetName")), .SheetTblNoName = Convert.ToString(sh("TblNoName")), .FormTypeNumber = 12, .DebitAccountId = toAccount, .CreditAccountId = fromAccount, .Amount = transferAmount, .Discount = 0D, .CurrID = currencyId, .CurrSarf = transferRate, .CostCenterId = shMaCcId, .DebitCostCenterId = shMaCcId, .CreditCostCenterId = shDaCcId, .Note = Text(body, "note", 500, "note")}
         Dim transferDims = ResolveDimensions(c, tx, user, body, "", Nothing)
         DemandRequiredProject(user, transferDims, "project_id", toAccount, fromAccount)
         ' The budget check uses the amount converted at the rate and rounded to 3 places, for

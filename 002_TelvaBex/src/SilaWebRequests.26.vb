@@ -135,7 +135,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Return final
     End Function
     Private Shared Function SendSms(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction,
-                                    user As WebUser, connectionString As String, smsRow As SilaSmsDebtRow) As SilaSmsSendResult
+                                    user As WebUser, connectionString As String, smsRow As VelratoSmsDebtRow) As VelratoSmsSendResult
         ' When set, the override replaces the whole send, including the shift user scope.
         If SmsSendOverride IsNot Nothing Then Return SmsSendOverride(smsRow)
         Using BeginShiftUserScope(c, tx, connectionString, user)

@@ -414,7 +414,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
     Private Shared Function BudgetAlert(ByVal user As WebUser, ByVal d As DocDims, ByVal field As String,
                                         ByVal debitAccount As Long, ByVal creditAccount As Long,
-                                        ByVal amount As Decimal, ByVal replaced As Decimal) As SilaProjectBudgetAlert
+                                        ByVal amount As Decimal, ByVal replaced As Decimal) As VelratoProjectBudgetAlert
         ' Without an item or with a non-positive amount there is nothing to check.
         If d.ProjectItemID <= 0 OrElse amount <= 0D Then Return Nothing
         Return CheckAlert(user, d, field,
@@ -423,7 +423,7 @@ Partial Public NotInheritable Class SilaWebRequests
     End Function
 
     Private Shared Function CheckAlert(ByVal user As WebUser, ByVal d As DocDims, ByVal field As String,
-                                       ByVal alert As SilaProjectBudgetAlert) As SilaProjectBudgetAlert
+                                       ByVal alert As VelratoProjectBudgetAlert) As VelratoProjectBudgetAlert
         If alert Is Nothing OrElse Not alert.NeedsAttention Then Return Nothing
         ' A blocking alert rejects users without the skip-budget right even when budget_ack is
         ' set. Users who have the right still need budget_ack.
@@ -434,7 +434,7 @@ Partial Public NotInheritable Class SilaWebRequests
     End Function
 
     Private Shared Sub MarkBudgetAlerts(ByVal c As SqlConnection, ByVal tx As SqlTransaction,
-                                        ByVal alerts As IEnumerable(Of SilaProjectBudgetAlert))
+                                        ByVal alerts As IEnumerable(Of VelratoProjectBudgetAlert))
         For Each a In alerts
             ' The threshold only ever rises, and alerts without a positive threshold are skipped.
             If a IsNot Nothing AndAlso a.Threshold > 0 Then SilaStoreRepository.Exec(c, tx,

@@ -115,10 +115,10 @@ Partial Public NotInheritable Class SilaWebRequests
         Demand(user, permission, "kind")
         DemandOwnerOrManager(user, Convert.ToInt64(NumberOf(row2, "SaveUser")), ResourceOf(permission))
 
-        Dim identity As New SilaDocumentClassificationIdentity(family, lockID, lockBranch)
+        Dim identity As New VelratoDocumentClassificationIdentity(family, lockID, lockBranch)
         ' The change runs on its own connection, outside c and tx. Its refusal codes are mapped to
         ' web codes below.
-        Dim result As SilaDocumentClassificationChangeResult =
+        Dim result As VelratoDocumentClassificationChangeResult =
             SilaDocumentClassificationChange.Execute(connectionString, user.UserNo,
                 actorClearance, identity, requestedLevel, "SilaWeb")
         If Not result.Ok Then Throw New SilaWebRejection(ClassifyRefusalCode(result.Code), "level")

@@ -219,13 +219,13 @@ Partial Public NotInheritable Class SilaWebRequests
                                               ByVal saveable As List(Of SilaImportRow),
                                               ByVal preview As SilaImportLookupPreview,
                                               ByVal existing As Integer) As Outcome
-        Dim context As SilaImportHostContext = setup.Context
+        Dim context As VelratoImportHostContext = setup.Context
         ' A category that would be created now but was not among the names
         ' the user saw and confirmed means the data changed since the check,
         ' and the save stops here.
         Dim held As New HashSet(Of String)(preview.NewValues.Select(Function(v) v.Key),
                                            StringComparer.Ordinal)
-        Dim snapshot As SilaItemCategoryHierarchySnapshot = SilaItemCategoryHierarchyService.Load(c, tx)
+        Dim snapshot As VelratoItemCategoryHierarchySnapshot = SilaItemCategoryHierarchyService.Load(c, tx)
         Dim confirmPreview As New SilaImportLookupPreview()
         SilaItemImportProfile.AddCategoryPreview(saveable, New SilaItemCategoryPathResolver(snapshot), confirmPreview)
         ' The category check is run again here, inside the transaction, against a category
@@ -257,7 +257,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Try
                 Dim categoryID As Long = SilaItemImportProfile.EnsureCategory(row, categories,
                     snapshot, created, c, tx, context.SaveUser, createdCategories)
-                Dim result As SilaItemCreationResult = SilaItemCreationService.CreateItemWithinTransaction(
+                Dim result As VelratoItemCreationResult = SilaItemCreationService.CreateItemWithinTransaction(
                     ImportItemRequest(row, categoryID, context, currencies), c, tx)
                 If result.IsSuccess Then
                     ' After the loop this holds the id of the last item created, which becomes
@@ -299,8 +299,8 @@ Partial Public NotInheritable Class SilaWebRequests
     ' blank is 0.
     Private Shared Function ImportItemRequest(ByVal row As SilaImportRow,
                                       ByVal categoryID As Long,
-                                      ByVal context As SilaImportHostContext,
-                                      ByVal currencies As Dictionary(Of String, Long)) As SilaItemCreationRequest
+                                      ByVal context As VelratoImportHostContext,
+                                      ByVal currencies As Dictionary(Of String, Long)) As VelratoItemCreationRequest
         ' ItemType, ItemMelsavel and ItemStopHaraka are fixed at 0 whatever the sheet holds. Keys
         ' are matched without regard to case.
         Dim additional As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
@@ -319,7 +319,7 @@ Partial Public NotInheritable Class SilaWebRequests
             {"ItemNote", row.GetText("ItemNote")},
             {"ItemStopHaraka", 0}
         }
-        Dim item As New SilaItemCreationRequest() With {
+        Dim item As New VelratoItemCreationRequest() With {
             .ItemName = row.GetText("ItemName"),
             .ItemCode = row.GetText("ItemCode"),
             .ItemCategoryID = If(categoryID <= 0, CType(Nothing, Long?), categoryID),
@@ -343,7 +343,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                          ByVal rows As List(Of SilaImportRow),
                                          ByVal saveable As List(Of SilaImportRow),
                                          ByVal existing As Integer) As Outcome
-        Dim context As SilaImportHostContext = setup.Context
+        Dim context As VelratoImportHostContext = setup.Context
         ' A parent read from the sheet, other than the one in the context,
         ' is checked against the signed-in user's permissions, once per
         ' parent.
@@ -372,7 +372,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim columns As HashSet(Of String) = SilaTreeImportProfile.ExistingColumns(c, tx)
         ' Each row keeps its own parent; a row without one is filed under
         ' the parent set in the context.
-        Dim accounts As SilaImportAccountLookup = SilaImportAccountLookup.Load(c, tx)
+        Dim accounts As VelratoImportAccountLookup = VelratoImportAccountLookup.Load(c, tx)
         Dim saved As New JArray()
         Dim createRowId As Long
         For Each row In saveable

@@ -361,12 +361,12 @@ Partial Public NotInheritable Class SilaWebRequests
             Dim permitChoice = SilaOrderDocumentFactory.PermitInvoiceBookChoice(c, tx, targetBookType, eligibleBooks)
             If permitChoice.Code = "not_set" Then Throw New SilaWebRejection("WEB_ORDER_PERMIT_INVOICE_BOOK_NOT_SET", "target", New InvalidOperationException(permitChoice.Problem))
             If permitChoice.Book Is Nothing Then Throw New SilaWebRejection("WEB_ORDER_PERMIT_INVOICE_BOOK_UNAVAILABLE", "target", New InvalidOperationException(permitChoice.Problem))
-            eligibleBooks = New List(Of SilaOrderTargetBook) From {permitChoice.Book}
+            eligibleBooks = New List(Of VelratoOrderTargetBook) From {permitChoice.Book}
         End If
         ' An explicit target sheet must be one of the eligible books. Without one, exactly one
         ' eligible book is needed.
         Dim requestedSheet = Id(body, "target_sheet_id", "target_sheet_id", False)
-        Dim targetBook As SilaOrderTargetBook
+        Dim targetBook As VelratoOrderTargetBook
         If requestedSheet > 0 Then
             targetBook = eligibleBooks.FirstOrDefault(Function(book) book.SheetID = requestedSheet)
             If targetBook Is Nothing Then Throw New SilaWebRejection("WEB_SHEET_NOT_ALLOWED", "target_sheet_id")

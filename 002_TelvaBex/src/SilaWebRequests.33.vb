@@ -32,7 +32,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If priceByLine.ContainsKey(lineID) Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", at & ".line_id")
             priceByLine(lineID) = price
         Next
-        Dim result As SilaOrderPricingResult = SilaOrderPricingService.PriceOrder(
+        Dim result As VelratoOrderPricingResult = SilaOrderPricingService.PriceOrder(
           c, tx, target.SheetID, target.DocumentID, priceByLine, user.UserNo,
           Function(key) user.Can(key))
         ' A permission shortfall is checked before Done, so it surfaces as permission denied
@@ -99,11 +99,11 @@ Partial Public NotInheritable Class SilaWebRequests
         If lines Is Nothing OrElse lines.Count = 0 OrElse lines.Count > 500 Then
             Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "lines")
         End If
-        Dim progress As List(Of SilaOrderLineProgress) =
+        Dim progress As List(Of VelratoOrderLineProgress) =
           SilaOrderFulfilmentService.LineProgress(c, tx, target.SheetID, target.DocumentID)
         ' ToDictionary throws ArgumentException if LineProgress ever returns the same LineID
         ' twice.
-        Dim byLine As Dictionary(Of Long, SilaOrderLineProgress) =
+        Dim byLine As Dictionary(Of Long, VelratoOrderLineProgress) =
           progress.ToDictionary(Function(progressLine) progressLine.LineID)
         Dim overdeliverKey As String = SilaOrderWorkflowHost.PermissionKey(
           17, "overdeliver")
@@ -121,7 +121,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Dim qty As Decimal = Amount(entry, "qty", at & ".qty", True)
             If qty <= 0D Then Throw New SilaWebRejection("WEB_QUANTITY_REQUIRED", at & ".qty")
             If quantities.ContainsKey(lineID) Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", at & ".line_id")
-            Dim item As SilaOrderLineProgress = Nothing
+            Dim item As VelratoOrderLineProgress = Nothing
             ' Lines missing from the progress list, lines whose ItemType is not 3, and lines
             ' without a production cap all get the same not-found rejection, so none of them can
             ' be produced.
@@ -148,7 +148,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Next
 
         Dim settings As SilaOrderWorkflowSettings = SilaOrderWorkflowSettings.Read(c, tx)
-        Dim targets As List(Of SilaOrderTargetBook) =
+        Dim targets As List(Of VelratoOrderTargetBook) =
           SilaOrderDocumentFactory.TargetBooks(c, tx, produceKindCode, 0L, Nothing, "").
             Where(Function(t) t.CanCreate).ToList()
         ' With a configured production sheet, only that book is eligible. If it cannot be created,
@@ -159,7 +159,7 @@ Partial Public NotInheritable Class SilaWebRequests
         End If
 
         Dim requestedTarget As Integer = Id(body, "target_sheet_id", "target_sheet_id", False)
-        Dim targetBook As SilaOrderTargetBook
+        Dim targetBook As VelratoOrderTargetBook
         ' An explicit target must be one of the eligible books. Without one, exactly one eligible
         ' book must exist, otherwise the caller has to choose.
         If requestedTarget > 0 Then
@@ -171,7 +171,7 @@ Partial Public NotInheritable Class SilaWebRequests
             targetBook = targets(0)
         End If
 
-        Dim result As SilaOrderCreateResult = SilaOrderDocumentFactory.CreateFromSource(
+        Dim result As VelratoOrderCreateResult = SilaOrderDocumentFactory.CreateFromSource(
           c, tx, New SilaOrderCreateRequest() With {
             .SourceDocType = target.SheetID, .SourceFatoraID = target.DocumentID,
             .Kind = SilaDocumentLinkKind.Produce, .TargetSheetID = targetBook.SheetID,

@@ -66,7 +66,7 @@ Partial Public NotInheritable Class SilaWebRequests
         desktopLaneReasons = Nothing
         desktopNumber = Nothing
         desktopNumberSheet = 0L
-        SilaDocumentNumbering.ClearCarried()
+        VelratoDocumentNumbering.ClearCarried()
         EndDesktopShift()
         EndDesktopWorkOrder()
     End Sub
@@ -97,14 +97,14 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Cleared before the checks so each number is reviewed at most once.
         desktopNumber = Nothing
         If request Is Nothing OrElse Array.IndexOf(DesktopNumberKinds, Convert.ToString(request("Kind"), CultureInfo.InvariantCulture)) < 0 Then Return
-        Dim used = SilaDocumentNumbering.NumberUsed(c, tx, s, nv, 0L, DesktopNumberDevice(request), False)
+        Dim used = VelratoDocumentNumbering.NumberUsed(c, tx, s, nv, 0L, DesktopNumberDevice(request), False)
         ' A negative result neither queues a wait nor carries the number.
         If used < 0 Then Return
         If used = 1 Then DesktopWaits(DesktopNumberUsedCode, "offline.document_no")
         ' A used number on a stock count waits but is not carried. Other kinds carry it even when
         ' used, and DesktopNumberRenumber replaces it after review.
         If used = 1 AndAlso Convert.ToString(request("Kind"), CultureInfo.InvariantCulture) = "stock.count.submit" Then Return
-        SilaDocumentNumbering.Carry(s, nv)
+        VelratoDocumentNumbering.Carry(s, nv)
     End Sub
     Friend Shared Function CountWaitingIsBranchMemo(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, sessionId As Long) As Boolean
         Try
@@ -123,8 +123,8 @@ Partial Public NotInheritable Class SilaWebRequests
     End Function
     Friend Shared Function CountPrintedNumber(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, sessionId As Long) As Tuple(Of Long, String)
         ' A number carried from this thread's request takes priority over the stored count.
-        If SilaDocumentNumbering.CarriedPending IsNot Nothing Then
-            Return Tuple.Create(SilaDocumentNumbering.CarriedSheet, SilaDocumentNumbering.CarriedPending)
+        If VelratoDocumentNumbering.CarriedPending IsNot Nothing Then
+            Return Tuple.Create(VelratoDocumentNumbering.CarriedSheet, VelratoDocumentNumbering.CarriedPending)
         End If
         Try
             Dim rows = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) r.* FROM sila_web.Request r WHERE r.Kind='stock.count.submit' AND r.State='awaiting_approval' AND ISNULL(r.DocumentID,0)=@d ORDER BY r.ReceivedUtc", "@d", sessionId)
@@ -140,7 +140,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If nv = "" OrElse nv.Length > 60 OrElse body("sheet_id") Is Nothing OrElse Not Long.TryParse(Convert.ToString(body("sheet_id"), CultureInfo.InvariantCulture), NumberStyles.None, CultureInfo.InvariantCulture, s) OrElse s <= 0 Then Return Nothing
             Dim device = DesktopNumberDevice(rows.Rows(0))
             ' Anything other than "free" (0) gives no printed number.
-            If SilaDocumentNumbering.NumberUsed(c, tx, s, nv, 0L, device, False) <> 0 Then Return Nothing
+            If VelratoDocumentNumbering.NumberUsed(c, tx, s, nv, 0L, device, False) <> 0 Then Return Nothing
             Return Tuple.Create(s, nv)
         Catch ex As JsonException
             Return Nothing
@@ -163,9 +163,9 @@ Partial Public NotInheritable Class SilaWebRequests
         If head.Rows.Count <> 1 Then Return ""
         Dim owned = Convert.ToString(head.Rows(0)("DocumentNo"), CultureInfo.InvariantCulture).Trim()
         ' Renumbering happens only while the document's own number still reports used.
-        If owned = "" OrElse SilaDocumentNumbering.NumberUsed(c, tx, sheetId, owned, documentId, DesktopNumberDevice(request), False) <> 1 Then Return ""
+        If owned = "" OrElse VelratoDocumentNumbering.NumberUsed(c, tx, sheetId, owned, documentId, DesktopNumberDevice(request), False) <> 1 Then Return ""
         Dim formType = Convert.ToInt64(head.Rows(0)("FormType"), CultureInfo.InvariantCulture)
-        Dim fresh = SilaDocumentNumbering.IssueNextFree(c, tx, sheetId, documentId)
+        Dim fresh = VelratoDocumentNumbering.IssueNextFree(c, tx, sheetId, documentId)
         Dim src = If(formType = 11L, "", If(formType = 25L, "TblFinancialTxn", If(Array.IndexOf(New Long() {8L, 9L, 12L, 19L, 20L, 21L}, formType) >= 0, "TblEsal", "TblFatora")))
         Dim srcKey = If(src = "TblFinancialTxn", "FinancialTxnID", If(src = "TblEsal", "EsalID", "FatoraID"))
         ' For form type 11 src is empty, so only TblQaidNo and the request row change.

@@ -115,9 +115,9 @@ Partial Public NotInheritable Class SilaWebRequests
         Return owner IsNot Nothing AndAlso Not IsDBNull(owner) AndAlso DateTime.Compare(documentDate.Date, Convert.ToDateTime(owner, CultureInfo.InvariantCulture).Date) < 0
     End Function
 
-    Private Shared Sub DesktopSerialReview(ByVal c As SqlClient.SqlConnection, ByVal tx As SqlClient.SqlTransaction, ByVal kind As Integer, ByVal draft As SilaInvoiceEntryDraft, ByVal review As DesktopReview)
+    Private Shared Sub DesktopSerialReview(ByVal c As SqlClient.SqlConnection, ByVal tx As SqlClient.SqlTransaction, ByVal kind As Integer, ByVal draft As VelratoInvoiceEntryDraft, ByVal review As DesktopReview)
         If review Is Nothing OrElse draft Is Nothing Then Return
-        For Each line As SilaInvoiceEntryLineDraft In draft.Items
+        For Each line As VelratoInvoiceEntryLineDraft In draft.Items
             If line.Serials Is Nothing OrElse line.Serials.Count = 0 Then Continue For
             For Each bad As SilaOfflineSerials.Conflict In SilaOfflineSerials.CheckLine(c, tx, kind, line.ItemId, line.Serials)
                 ' The detail is "item name — serial". A null item name becomes empty.
@@ -290,7 +290,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Return out
     End Function
 
-    Private Shared Function DesktopReceiptReplay(ByVal c As SqlClient.SqlConnection, ByVal tx As SqlClient.SqlTransaction, ByVal request As DataRow, ByVal body As Newtonsoft.Json.Linq.JObject, ByVal draft As SilaReceiptEntryDraft, ByVal reasons As List(Of SilaWebRejection)) As SilaReceiptReplayFields
+    Private Shared Function DesktopReceiptReplay(ByVal c As SqlClient.SqlConnection, ByVal tx As SqlClient.SqlTransaction, ByVal request As DataRow, ByVal body As Newtonsoft.Json.Linq.JObject, ByVal draft As VelratoReceiptEntryDraft, ByVal reasons As List(Of SilaWebRejection)) As SilaReceiptReplayFields
         ' Returns Nothing for non-desktop requests or when none of the desktop extra fields are
         ' present.
         If Not desktopRequestActive OrElse Not IsDesktopRow(request) OrElse Not DesktopReceiptExtraFields.Any(Function(key As String) Present(body, key)) Then Return Nothing

@@ -219,7 +219,7 @@ Partial Public NotInheritable Class SilaWebRequests
         RequireAccountNature(c, tx, user, toAccount, "to_account_id", fromAccount, "from_account_id", reasons)
         TakeDesktopLaneReasons(reasons)
         ' The receiving account is debited and the source account is credited.
-        Dim draft As New SilaReceiptEntryDraft() With {
+        Dim draft As New VelratoReceiptEntryDraft() With {
             .SheetId = sheetId,
             .SheetName = CStr(sheetRow("SheetName")),
             .SheetTblNoName = Convert.ToString(sheetRow("TblNoName"), CultureInfo.InvariantCulture),
@@ -239,7 +239,7 @@ Partial Public NotInheritable Class SilaWebRequests
         DemandRequiredProject(user, dims, "project_id", New Integer() {toAccount, fromAccount})
         ' The budget is checked on the local value, e.g. amount 100 at rate 3.75 gives 375.000.
         ' The discount is not included.
-        MarkBudgetAlerts(c, tx, New SilaProjectBudgetAlert() {BudgetAlert(user, dims, "project_item_id", toAccount, fromAccount, Decimal.Round(amountValue * rate, 3), 0D)})
+        MarkBudgetAlerts(c, tx, New VelratoProjectBudgetAlert() {BudgetAlert(user, dims, "project_item_id", toAccount, fromAccount, Decimal.Round(amountValue * rate, 3), 0D)})
         Dim review As DesktopReview = ReviewDesktopDocument(c, tx, request, body)
         Dim effectiveDate As Date? = Nothing
         ' The reviewed date is used only when it was not corrected and its period is not locked.
@@ -250,7 +250,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Any collected reason saves the receipt unposted.
         Dim waiting As Boolean = reasons.Count > 0
         Dim shiftId As Long = OpenShift(c, tx, user, Nothing)
-        Dim saved As SilaReceiptEntrySaveResult = SilaReceiptEntryService.SaveWebReceipt(c, tx, draft, CInt(user.UserNo), shiftId, effectiveDate, True, replay)
+        Dim saved As VelratoReceiptEntrySaveResult = SilaReceiptEntryService.SaveWebReceipt(c, tx, draft, CInt(user.UserNo), shiftId, effectiveDate, True, replay)
         TagReceipt(c, tx, saved.DocumentType, saved.EsalID, saved.QaidID, dims, False)
         Dim settlements As New List(Of SilaReceiptCurrencySettlement)()
         ' Currency settlement runs before a waiting draft is preserved, and its results are passed

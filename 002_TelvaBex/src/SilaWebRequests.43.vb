@@ -143,7 +143,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If newDate.HasValue Then header.Columns("DocumentDate") = newDate.Value
         Dim ddims As DocDims = ResolveDimensions(c, tx, user, body, "", DocDimsOf(t.Header))
         Dim postLater = post
-        Dim result As SilaInvoiceEntrySaveResult = SilaInvoiceEntryService.ReplaceWebInvoice(c, tx, t.SheetID, t.DocumentID, prepared.Draft, CInt(user.UserNo),
+        Dim result As VelratoInvoiceEntrySaveResult = SilaInvoiceEntryService.ReplaceWebInvoice(c, tx, t.SheetID, t.DocumentID, prepared.Draft, CInt(user.UserNo),
              postLater, prepared.CashBox,
              prepared.CreditSale, prepared.CardTreeID, prepared.CardAmount, header.Columns, Nothing, prepared.Expenses,
              If(desktop IsNot Nothing, desktop.RepRows, Nothing), If(desktop IsNot Nothing, desktop.Asserted, Nothing))

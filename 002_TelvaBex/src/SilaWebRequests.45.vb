@@ -241,7 +241,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' rejections, the caller's savepoint rollback also undoes this step.
         If Not t.Waiting Then BranchDocReceiptState(c, tx, user, t, False)
 
-        Dim result As SilaReceiptEntrySaveResult
+        Dim result As VelratoReceiptEntrySaveResult
         Dim sheetName As String
         If expense Then
             Allow(body, "", CurrencyV2Fields.Concat({"offline", "approve"}).ToArray())
@@ -252,7 +252,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' above has run by this point.
             Dim held As List(Of SilaWebRejection) = BranchDocBlocking(rejections, force, row)
             If held.Count > 0 Then Return held
-            MarkBudgetAlerts(c, tx, New SilaProjectBudgetAlert() {BudgetAlert(user, headerDims, "project_item_id", draft.DebitAccountId, draft.CreditAccountId, draft.DebitLocal, itemAmount)})
+            MarkBudgetAlerts(c, tx, New VelratoProjectBudgetAlert() {BudgetAlert(user, headerDims, "project_item_id", draft.DebitAccountId, draft.CreditAccountId, draft.DebitLocal, itemAmount)})
             result = SilaReceiptEntryService.ReplaceWebCurrencyEsal(c, tx, t.DocumentID, draft, CInt(user.UserNo))
         Else
             Allow(body, "", ReceiptFieldNames(True))
@@ -265,7 +265,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 .CreditCostCenterID = CInt(NumberOf(t.Header, "TreeCostID_da")),
                 .CurrencyID = CInt(NumberOf(t.Header, "CurrID")),
                 .Rate = NumberOf(t.Header, "CurrSarf")}
-            Dim draft As SilaReceiptEntryDraft = PrepareReceipt(c, tx, user, body, t.Kind, t.SheetID, defaults, rejections)
+            Dim draft As VelratoReceiptEntryDraft = PrepareReceipt(c, tx, user, body, t.Kind, t.SheetID, defaults, rejections)
             TakeDesktopLaneReasons(rejections)
             Dim replayFields As SilaReceiptReplayFields = DesktopReceiptReplay(c, tx, row, body, draft, rejections)
             If replayFields Is Nothing Then replayFields = New SilaReceiptReplayFields()
@@ -275,7 +275,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If held.Count > 0 Then Return held
             ' The budget check uses the amount converted at the draft rate and rounded to 3
             ' places. For example, 100 × 3.75 gives 375.000. A null amount counts as 0.
-            MarkBudgetAlerts(c, tx, New SilaProjectBudgetAlert() {BudgetAlert(user, headerDims, "project_item_id", draft.DebitAccountId, draft.CreditAccountId, Decimal.Round(draft.Amount.GetValueOrDefault() * draft.CurrSarf, 3), itemAmount)})
+            MarkBudgetAlerts(c, tx, New VelratoProjectBudgetAlert() {BudgetAlert(user, headerDims, "project_item_id", draft.DebitAccountId, draft.CreditAccountId, Decimal.Round(draft.Amount.GetValueOrDefault() * draft.CurrSarf, 3), itemAmount)})
             result = SilaReceiptEntryService.ReplaceWebReceipt(c, tx, t.DocumentID, draft, CInt(user.UserNo), replayFields)
             TagReceipt(c, tx, t.SheetID, t.DocumentID, result.QaidID, headerDims, Not dim0.IsEmpty)
             ApplyReceiptCurrency(c, tx, draft, result, Nothing)

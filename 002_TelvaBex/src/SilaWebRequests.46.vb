@@ -231,7 +231,7 @@ Partial Public NotInheritable Class SilaWebRequests
         RequireAccountNature(c, tx, user, toAcc, "to_account_id", fromAccount, "from_account_id", laneBlocking)
         TakeDesktopLaneReasons(laneBlocking)
         blocking.AddRange(laneBlocking)
-        Dim dr As New SilaReceiptEntryDraft With {.SheetId = t.SheetID, .SheetName = CStr(nsheet("SheetName")), .SheetTblNoName = Convert.ToString(nsheet("TblNoName"), CultureInfo.InvariantCulture), .FormTypeNumber = 12, .DebitAccountId = toAcc, .CreditAccountId = fromAccount, .Amount = total, .Discount = discount, .CurrID = cur, .CurrSarf = rate, .CostCenterId = costCenter, .DebitCostCenterId = costCenter, .CreditCostCenterId = toCost, .Note = Text(body, "note", 500, "note")}
+        Dim dr As New VelratoReceiptEntryDraft With {.SheetId = t.SheetID, .SheetName = CStr(nsheet("SheetName")), .SheetTblNoName = Convert.ToString(nsheet("TblNoName"), CultureInfo.InvariantCulture), .FormTypeNumber = 12, .DebitAccountId = toAcc, .CreditAccountId = fromAccount, .Amount = total, .Discount = discount, .CurrID = cur, .CurrSarf = rate, .CostCenterId = costCenter, .DebitCostCenterId = costCenter, .CreditCostCenterId = toCost, .Note = Text(body, "note", 500, "note")}
         Dim def As DocDims = DocDimsOf(target)
         Dim requestDims As DocDims = ResolveDimensions(c, tx, user, body, "", def)
         DemandRequiredProject(user, requestDims, "project_id", toAcc, fromAccount)
@@ -246,7 +246,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' gives 375.000.
         MarkBudgetAlerts(c, tx, {BudgetAlert(user, requestDims, "project_item_id", toAcc, fromAccount, Decimal.Round(total * rate, 3), 0@)})
         If Not t.Waiting Then BranchDocTransferState(c, tx, user, t, False)
-        Dim saved As SilaReceiptEntrySaveResult = SilaReceiptEntryService.ReplaceWebReceipt(c, tx, t.DocumentID, dr, CInt(user.UserNo), replay)
+        Dim saved As VelratoReceiptEntrySaveResult = SilaReceiptEntryService.ReplaceWebReceipt(c, tx, t.DocumentID, dr, CInt(user.UserNo), replay)
         TagReceipt(c, tx, t.SheetID, t.DocumentID, saved.QaidID, requestDims, Not def.IsEmpty)
         ' The new date goes to the receipt and its journal header. QaidDate is set through
         ' sp_executesql so the batch still compiles on databases without that column.

@@ -24,7 +24,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Sub DesktopDriverPayment(
         c As SqlConnection, tx As SqlTransaction,
         request As DataRow, body As JObject,
-        draft As SilaReceiptEntryDraft, r As SilaReceiptReplayFields,
+        draft As VelratoReceiptEntryDraft, r As SilaReceiptReplayFields,
         reasons As List(Of SilaWebRejection))
         If Not (Present(body, "driver_id") OrElse Present(body, "driver_reservation")) Then Return
         ' Driver fields belong only to form type 9 drafts. With any other draft, or none, the
@@ -270,7 +270,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If(dims.ProjectID > 0, CType(dims.ProjectID, Object), ""),
             If(dims.BranchID > 0, CType(dims.BranchID, Object), ""),
             If(dims.ProjectItemID > 0, CType(dims.ProjectItemID, Object), ""))
-        Dim fastSave As SilaReceiptFastSaveRequest = Nothing
+        Dim fastSave As VelratoReceiptFastSaveRequest = Nothing
         Dim costCenterValue = New Decimal(costCenterId)
         ' The lambda closes over the fastSave variable, which is still Nothing here. It reads the
         ' request assigned below only when CommitWithin invokes it, so invoking it before that
@@ -281,7 +281,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 receiptAmount, note, baseCurrencyId, discount, discountRuleTree, sheetName,
                 naqabaTreeId, naqabaAmount, baladyTreeId, baladyAmount, driverCost,
                 driverIsWorker, accountId, driverTreeId, driverAmount)
-        fastSave = New SilaReceiptFastSaveRequest With {
+        fastSave = New VelratoReceiptFastSaveRequest With {
             .ConnectionString = connectionString,
             .Culture = CultureInfo.InvariantCulture, .UiCulture = CultureInfo.InvariantCulture,
             .SheetID = sheetId, .FormType = 21, .NumberTable = numberTable,
@@ -440,10 +440,10 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim sheetId = Id(body, "sheet_id", "sheet_id", False)
         Dim documentNo As String = Nothing
         ' The carried number is used only when its sheet matches the request's sheet_id.
-        If sheetId > 0 AndAlso SilaDocumentNumbering.CarriedSheet = sheetId Then _
-            documentNo = SilaDocumentNumbering.CarriedPending
+        If sheetId > 0 AndAlso VelratoDocumentNumbering.CarriedSheet = sheetId Then _
+            documentNo = VelratoDocumentNumbering.CarriedPending
         ' a pending election must never bleed into another document's save
-        SilaDocumentNumbering.ClearCarried()
+        VelratoDocumentNumbering.ClearCarried()
         ' Reasons are final here: waiting is handed to SaveDailyWageWithin and decides whether the
         ' accrual waits.
         Dim waiting = reasons.Count > 0

@@ -137,7 +137,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 ' journalNos, and only the first used number is reported.
                 If bc.JournalNo <> "" Then
                     ' a number already used locally is reported, a free one is carried.
-                    If SilaDocumentNumbering.NumberUsed(c, tx, journalSheetId, bc.JournalNo, 0, off.Device, False) = 1 Then
+                    If VelratoDocumentNumbering.NumberUsed(c, tx, journalSheetId, bc.JournalNo, 0, off.Device, False) = 1 Then
                         If Not info.Any(Function(r As SilaWebRejection) r.Code = DesktopNumberUsedCode) Then info.Add(New SilaWebRejection(DesktopNumberUsedCode, bc.JournalNo))
                     Else
                         journalNos(bc.Key) = bc.JournalNo
@@ -230,10 +230,10 @@ Partial Public NotInheritable Class SilaWebRequests
         For Each jn As String In journalNos.Values
             ' Numbers are carried only after a success, or after an earlier close by the same
             ' user. ClearCarried runs after every carried number has been allocated.
-            SilaDocumentNumbering.Carry(journalSheetId, jn)
-            SilaDocumentNumbering.TryAllocate(c, tx, journalSheetId, Nothing)
+            VelratoDocumentNumbering.Carry(journalSheetId, jn)
+            VelratoDocumentNumbering.TryAllocate(c, tx, journalSheetId, Nothing)
         Next
-        SilaDocumentNumbering.ClearCarried()
+        VelratoDocumentNumbering.ClearCarried()
         Return FinishBranchClose(c, tx, requestId, shiftId, moment, off, review, info)
     End Function
 

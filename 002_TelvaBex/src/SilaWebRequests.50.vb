@@ -92,7 +92,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If quantity <= 0D Then Throw New SilaWebRejection("WEB_QUANTITY_REQUIRED", pathBase & "quantity")
             contributions.Add(Tuple.Create(outputRef, rawRef, quantity))
         Next
-        Dim expenses As New List(Of SilaInvoiceExpenseLine)
+        Dim expenses As New List(Of VelratoInvoiceExpenseLine)
         For Each item In ManufacturingArray(body, "expenses")
             Dim pathBase As String = "expenses[" & expenses.Count.ToString(CultureInfo.InvariantCulture) & "]."
             Dim o = TryCast(item, JObject)
@@ -105,7 +105,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' An explicit rate replaces the currency's stored rate for this expense only.
             If Present(o, "rate") Then rate2 = RateValue(o, "rate", pathBase & "rate")
             ' SortOrder is read before Add, so expense sort orders start at 0.
-            expenses.Add(New SilaInvoiceExpenseLine With {.TreeID = treeId, .CurrID = curId, .CurrSarf = rate2,
+            expenses.Add(New VelratoInvoiceExpenseLine With {.TreeID = treeId, .CurrID = curId, .CurrSarf = rate2,
                                                        .CurrCredit = Amount(o, "amount", pathBase & "amount", True),
                                                        .Note = Text(o, "note", 500, pathBase & "note"), .SortOrder = expenses.Count})
         Next

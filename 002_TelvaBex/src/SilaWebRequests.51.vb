@@ -10,7 +10,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                                outputs As List(Of ManufacturingLine),
                                                raws As List(Of ManufacturingLine),
                                                parts As List(Of Tuple(Of String, String, Decimal)),
-                                               expenses As List(Of SilaInvoiceExpenseLine),
+                                               expenses As List(Of VelratoInvoiceExpenseLine),
                                                mode As Integer, relative As Boolean, rawStore As Integer,
                                                costCenter As Integer, currencyId As Integer, rate As Decimal)
         Dim batchOutputs As New List(Of SilaManufacturingBatchOutput)
@@ -75,7 +75,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 ' Each part names a raw (Item1), an output (Item2) and a base quantity (Item3). An
                 ' unmatched reference makes First throw and abort the transaction.
                 Dim raw = raws.First(Function(r) r.OutputRef = part.Item1)
-                contributions.Add(New SilaManufacturingBatchContribution With {
+                contributions.Add(New VelratoManufacturingBatchContribution With {
                     .OutputLineID = outputs.First(Function(o) o.OutputRef = part.Item2).IdNumber,
                     .RawLineID = raw.IdNumber,
                     .RawItemID = raw.ItemId,

@@ -272,7 +272,7 @@ Partial Public NotInheritable Class SilaWebRequests
     End Function
 
     Friend Shared Sub DesktopDocumentWritten(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction,
-                                             result As SilaInvoiceEntrySaveResult)
+                                             result As VelratoInvoiceEntrySaveResult)
         Dim pending = desktopWorkOrderPending
         ' Only invoice-family documents that were saved with a FatoraID are linked.
         If pending IsNot Nothing AndAlso pending.Family = LockFamilyInvoice AndAlso result IsNot Nothing AndAlso

@@ -309,7 +309,7 @@ Partial Public NotInheritable Class SilaWebRequests
     End Function
 
     Private Shared Sub DesktopBranchLine(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, line As JObject, path As String,
-                                  draftLine As SilaInvoiceEntryLineDraft)
+                                  draftLine As VelratoInvoiceEntryLineDraft)
 
 
         If line("store_id") IsNot Nothing Then
@@ -401,7 +401,7 @@ Partial Public NotInheritable Class SilaWebRequests
     ''' <summary>
     ''' Returns Nothing when there are neither differing totals nor cost legs.
     ''' </summary>
-    Friend Shared Function DesktopAssertedExtra(saved As SilaInvoiceEntrySaveResult) As JObject
+    Friend Shared Function DesktopAssertedExtra(saved As VelratoInvoiceEntrySaveResult) As JObject
         Dim extra As JObject = Nothing
         If saved.TotalsDiffer IsNot Nothing Then
             extra = New JObject(New JProperty("totals_differ", New JArray(saved.TotalsDiffer.ToArray())))

@@ -9,7 +9,7 @@ Partial Public NotInheritable Class SilaWebRequests
     ''' before any row is written, so a review rejection leaves no marble rows behind. Malformed
     ''' envelopes throw instead of being added to review.
     ''' </summary>
-    Private Shared Sub WriteDesktopMarble(c As SqlConnection, tx As SqlTransaction, request As DataRow, offline As OfflineCapture, marble As JObject, body As JObject, saved As SilaInvoiceEntrySaveResult, review As List(Of SilaWebRejection))
+    Private Shared Sub WriteDesktopMarble(c As SqlConnection, tx As SqlTransaction, request As DataRow, offline As OfflineCapture, marble As JObject, body As JObject, saved As VelratoInvoiceEntrySaveResult, review As List(Of SilaWebRejection))
         Dim fail = New Action(Of String)(
             Sub(field As String)
                 review.Add(New SilaWebRejection("WEB_REJECTED", field))

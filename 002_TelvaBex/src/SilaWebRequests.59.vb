@@ -45,7 +45,7 @@ Partial Public NotInheritable Class SilaWebRequests
             webRequestDocumentID = CLng(NumberOf(qaidRows.Rows(0), "DocumentID"))
             ' Uniqueness is checked against the accrual row's own DocumentType and DocumentID, not
             ' the invoice's sheet.
-            If SilaDocumentNumbering.NumberUsed(c, tx, webRequestSheetID, accrualNo, webRequestDocumentID, Convert.ToString(webRequest.Rows(0)("OfflineDevice"), CultureInfo.InvariantCulture), False) <> 0 Then Exit Sub
+            If VelratoDocumentNumbering.NumberUsed(c, tx, webRequestSheetID, accrualNo, webRequestDocumentID, Convert.ToString(webRequest.Rows(0)("OfflineDevice"), CultureInfo.InvariantCulture), False) <> 0 Then Exit Sub
             SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaidNo SET DocumentNo=@n WHERE QaidID=@q", "@n", accrualNo, "@q", qaidID)
         End Sub
         ''' <summary>
@@ -109,11 +109,11 @@ Partial Public NotInheritable Class SilaWebRequests
         ''' This works on the last draft item, so it must run right after the item for this line is
         ''' appended.
         ''' </summary>
-        Private Shared Sub DesktopSlabLine(c As SqlConnection, tx As SqlTransaction, line As JObject, path As String, draft As SilaInvoiceEntryDraft)
+        Private Shared Sub DesktopSlabLine(c As SqlConnection, tx As SqlTransaction, line As JObject, path As String, draft As VelratoInvoiceEntryDraft)
             If Not desktopRequestActive OrElse draft Is Nothing OrElse draft.Items.Count = 0 OrElse Not Present(line, "barcode_ref") Then Return
             If desktopSlabDraft IsNot draft Then
                 desktopSlabDraft = draft
-                desktopSlabLines = New HashSet(Of SilaInvoiceEntryLineDraft)
+                desktopSlabLines = New HashSet(Of VelratoInvoiceEntryLineDraft)
             End If
             Dim draftLine = draft.Items(draft.Items.Count - 1)
             Dim code = Text(line, "barcode_ref", ImportMaxColumns, path & "barcode_ref").Trim()
@@ -146,7 +146,7 @@ Partial Public NotInheritable Class SilaWebRequests
             desktopSlabLines.Add(draftLine)
         End Sub
 
-        Private Shared Function DesktopSlabOwned(c As SqlConnection, tx As SqlTransaction, draft As SilaInvoiceEntryDraft, index As Integer, selfDocumentId As Long, selfSheetId As Integer) As Boolean
+        Private Shared Function DesktopSlabOwned(c As SqlConnection, tx As SqlTransaction, draft As VelratoInvoiceEntryDraft, index As Integer, selfDocumentId As Long, selfSheetId As Integer) As Boolean
             ' Returns False for any line that DesktopSlabLine did not resolve for this same draft.
             If desktopSlabLines Is Nothing OrElse desktopSlabDraft IsNot draft OrElse Not desktopSlabLines.Contains(draft.Items(index)) Then Return False
             Dim slabLine = draft.Items(index)
@@ -173,7 +173,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Return True
         End Function
 
-        Private Shared Sub DesktopKeepSlabsSoldElsewhere(c As SqlConnection, tx As SqlTransaction, draft As SilaInvoiceEntryDraft, sheet As Integer, invoice As Integer)
+        Private Shared Sub DesktopKeepSlabsSoldElsewhere(c As SqlConnection, tx As SqlTransaction, draft As VelratoInvoiceEntryDraft, sheet As Integer, invoice As Integer)
             If Not desktopRequestActive OrElse desktopSlabLines Is Nothing OrElse desktopSlabDraft IsNot draft OrElse desktopSlabLines.Count = 0 Then Return
             ' This only ever sets BarcodeSale to 1 and never clears it. The other invoice must not
             ' be waiting (a NULL DocumentWait counts as waiting), must not be deleted, must be on
@@ -431,7 +431,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
         ' A sales/returns invoice resolved into the desktop draft shape.
         Friend NotInheritable Class PreparedInvoice
-            Public Draft As SilaInvoiceEntryDraft
+            Public Draft As VelratoInvoiceEntryDraft
             Public CashBox As Integer
             Public CreditSale As Boolean
             Public Post As Boolean

@@ -177,7 +177,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private NotInheritable Class ImportSetup
         Public Key As String = ""
         Public Profile As SilaImportProfile
-        Public Context As SilaImportHostContext
+        Public Context As VelratoImportHostContext
         Public FormType As Integer
         Public SheetID As Integer
         Public KindName As String = ""
@@ -302,7 +302,7 @@ Partial Public NotInheritable Class SilaWebRequests
     End Class
 
     Private NotInheritable Class ReservationEdit
-        Public Request As SilaReceiptFastSaveRequest
+        Public Request As VelratoReceiptFastSaveRequest
         Public EsalColumns As New List(Of String)
         Public QaidNoColumns As New List(Of String)
         Public Review As New List(Of SilaWebRejection)

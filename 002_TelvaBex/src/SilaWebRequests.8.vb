@@ -211,7 +211,7 @@ Private Shared Function StoredHotelStay(header As DataRow) As HotelStay
     ' Times are cut to the date, and a missing or null RoomStatus reads as 1.
     Return New HotelStay With {.RoomID = CLng(NumberOf(header, "RoomID")), .CheckIn = CDate(header("CheckInDate")).Date, .CheckOut = CDate(header("CheckOutDate")).Date, .Status = If(header.Table.Columns.Contains("RoomStatus") AndAlso Not IsDBNull(header("RoomStatus")), CInt(NumberOf(header, "RoomStatus")), 1)}
 End Function
-Private Shared Sub DemandHotelStay(c As SqlConnection, tx As SqlTransaction, user As WebUser, stay As HotelStay, sent As Boolean, draft As SilaInvoiceEntryDraft, sheetId As Integer, documentId As Integer)
+Private Shared Sub DemandHotelStay(c As SqlConnection, tx As SqlTransaction, user As WebUser, stay As HotelStay, sent As Boolean, draft As VelratoInvoiceEntryDraft, sheetId As Integer, documentId As Integer)
     If stay Is Nothing Then
         If Not DesktopWaits("WEB_ROOM_REQUIRED", "hotel.room_id") Then Throw New SilaWebRejection("WEB_ROOM_REQUIRED", "hotel.room_id")
         Exit Sub

@@ -74,7 +74,7 @@ Partial Public NotInheritable Class SilaWebRequests
         End Select
     End Function
 
-    Private Shared Function AutoPurchaseShortages(c As SqlConnection, tx As SqlTransaction, user As WebUser, kind As Integer, sh As DataRow, draft As SilaInvoiceEntryDraft) As List(Of AutoPurchaseShortage)
+    Private Shared Function AutoPurchaseShortages(c As SqlConnection, tx As SqlTransaction, user As WebUser, kind As Integer, sh As DataRow, draft As VelratoInvoiceEntryDraft) As List(Of AutoPurchaseShortage)
         Dim result As New List(Of AutoPurchaseShortage)
         ' An empty list, not Nothing, when the kind, draft or settings exclude auto purchase.
         If Array.IndexOf(AutoPurchaseKinds, kind) < 0 OrElse draft Is Nothing OrElse draft.Items Is Nothing Then Return result

@@ -175,7 +175,7 @@ Partial Public NotInheritable Class SilaWebRequests
         BranchDocLinkedWanted(c, tx, row, body, h, existing, reviews, invoiceSheet, invoiceId, links)
         ' The cash box column depends on kind: TreeID_ma for 8, TreeID_da otherwise.
         Dim defaults As New EditDefaults With {.CostCenterID = CInt(NumberOf(h, "TreeCostID")), .CashBoxID = CInt(NumberOf(h, If(t.Kind = 8, "TreeID_ma", "TreeID_da"))), .DebitCostCenterID = CInt(NumberOf(h, "TreeCostID_ma")), .CreditCostCenterID = CInt(NumberOf(h, "TreeCostID_da")), .CurrencyID = CInt(NumberOf(h, "CurrID")), .Rate = NumberOf(h, "CurrSarf")}
-        Dim receiptData As SilaReceiptEntryDraft = PrepareReceipt(c, tx, user, body, t.Kind, t.SheetID, defaults, reviews)
+        Dim receiptData As VelratoReceiptEntryDraft = PrepareReceipt(c, tx, user, body, t.Kind, t.SheetID, defaults, reviews)
         TakeDesktopLaneReasons(reviews)
         ' Any replay reasons go into a throwaway list. The invoice fields are zeroed so that
         ' ReplaceWebReceipt writes no invoice links; the header link and link rows are rewritten
@@ -209,7 +209,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' A posted receipt is unposted before it is replaced. It is posted again below only when
         ' post is set.
         If Not t.Waiting Then BranchDocReceiptState(c, tx, user, t, False)
-        Dim result As SilaReceiptEntrySaveResult = SilaReceiptEntryService.ReplaceWebReceipt(c, tx, t.DocumentID, receiptData, CInt(user.UserNo), linksBeforeDates)
+        Dim result As VelratoReceiptEntrySaveResult = SilaReceiptEntryService.ReplaceWebReceipt(c, tx, t.DocumentID, receiptData, CInt(user.UserNo), linksBeforeDates)
         TagReceipt(c, tx, t.SheetID, t.DocumentID, result.QaidID, resolvedDims, Not receiptDims.IsEmpty)
         Dim receiptDate As Date? = newDateOf(row)
         If receiptDate IsNot Nothing Then SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET DocumentDate=@d WHERE EsalID=@e AND DocumentType=@s; UPDATE dbo.TblQaidNo SET DocumentDate=@d WHERE QaidID=@q;",

@@ -176,7 +176,7 @@ Partial Public NotInheritable Class SilaWebRequests
     ''' These are Shared, not ThreadStatic, so an assignment is seen by every thread. Both are
     ''' Nothing until set.
     ''' </summary>
-    Friend Shared SmsSendOverride As Func(Of SilaSmsDebtRow, SilaSmsSendResult)
+    Friend Shared SmsSendOverride As Func(Of VelratoSmsDebtRow, VelratoSmsSendResult)
     Friend Shared WhatsAppEntitlementOverride As Func(Of Boolean)
     Private Const AllowWebCurrencyDocuments As Boolean = True
 
@@ -375,8 +375,8 @@ Partial Public NotInheritable Class SilaWebRequests
     Friend Const DesktopSlabQuantityCode As String = "WEB_DESKTOP_SLAB_QUANTITY"
     Private Const MaxSlabRows As Integer = 5000
     <ThreadStatic>
-    Private Shared desktopSlabDraft As SilaInvoiceEntryDraft
+    Private Shared desktopSlabDraft As VelratoInvoiceEntryDraft
     <ThreadStatic>
-    Private Shared desktopSlabLines As HashSet(Of SilaInvoiceEntryLineDraft)
+    Private Shared desktopSlabLines As HashSet(Of VelratoInvoiceEntryLineDraft)
 
 End Class

@@ -306,7 +306,7 @@ Friend NotInheritable Class SilaWebSecureLink
         Try
             ' The elevated runner is started only when there is something to wire, so no
             ' elevation prompt appears for nothing.
-            If tlsHost <> "" OrElse tunnel IsNot Nothing Then wired = SilaWebElevatedRunner.Run(New SilaWebElevatedPlan() With {.TlsHost = tlsHost, .TunnelHost = If(tunnel IsNot Nothing, tunnel.Host, ""), .TunnelTokenFile = If(tunnel IsNot Nothing, tunnel.TokenFile, "")}, Nothing, connectionString, "")
+            If tlsHost <> "" OrElse tunnel IsNot Nothing Then wired = SilaWebElevatedRunner.Run(New VelratoWebElevatedPlan() With {.TlsHost = tlsHost, .TunnelHost = If(tunnel IsNot Nothing, tunnel.Host, ""), .TunnelTokenFile = If(tunnel IsNot Nothing, tunnel.TokenFile, "")}, Nothing, connectionString, "")
         Finally
             ' The token file is removed whether the elevated run succeeded, failed or threw.
             If tunnel IsNot Nothing Then DiscardTunnelTokenFile(tunnel.TokenFile)

@@ -211,7 +211,7 @@ Partial Public Class SilaWebSettingsControl
     ''' الرابط العام من السحابة: يقرأ إعداده إن كان متاحًا لهذه الشركة، ويعرض حالته في ملاحظته.
     ''' </summary>
     Private Sub LoadShareRelay()
-        Dim settings As SilaWebShareRelaySettings = Nothing
+        Dim settings As VelratoWebShareRelaySettings = Nothing
         Try
             settings = SilaWebShareRelay.ReadSettings(repo.ConnectionString)
         Catch ex As InvalidOperationException
@@ -484,7 +484,7 @@ Partial Public Class SilaWebSettingsControl
     Private Function OneClickHost() As ISilaWebOneClickHost
         ' The two-argument If returns TestHost when it is set and builds this company's host
         ' otherwise.
-        Return If(SilaWebOneClick.TestHost, New SilaWebOneClickHost(repo, Convert.ToString(SysCompanyName)))
+        Return If(SilaWebOneClick.TestHost, New VelratoWebOneClickHost(repo, Convert.ToString(SysCompanyName)))
     End Function
 
     ''' <summary>يضبط حالة التشغيل الجاري وزرَّي التشغيل والإلغاء.</summary>

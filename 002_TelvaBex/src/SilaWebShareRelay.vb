@@ -38,7 +38,7 @@ Public NotInheritable Class SilaWebShareRelay
     Private Shared _failures As Integer
     Private Shared _session As String
     Private Shared _sessionKey As String
-    Private Shared _context As SilaWebShareRelayContext
+    Private Shared _context As VelratoWebShareRelayContext
     Private Shared _contextCloud As Boolean
     Private Shared _writtenState As String
     Private Shared _lastState As String = "لم تبدأ روابط السحابة بعد."
@@ -52,7 +52,7 @@ Public NotInheritable Class SilaWebShareRelay
     Private Shared _contextReason As String = ""
     Private Shared _contextUntilUtc As Date = Date.MinValue
     Private Shared ReadOnly LogosSent As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-    Friend Shared TestLocal As SilaWebShareRelayContext
+    Friend Shared TestLocal As VelratoWebShareRelayContext
     Friend Shared TestCloud As Boolean?
     Friend Shared TestClock As Func(Of Date)
     Friend Shared TestRetryDelay As TimeSpan?
@@ -100,7 +100,7 @@ Public NotInheritable Class SilaWebShareRelay
         End Get
     End Property
 
-    Private Shared Function Capture(ByRef reason As String, ByRef cloud As Boolean) As SilaWebShareRelayContext
+    Private Shared Function Capture(ByRef reason As String, ByRef cloud As Boolean) As VelratoWebShareRelayContext
         reason = ""
         cloud = False
         If TestCloud.HasValue AndAlso TestCloud.Value Then
@@ -119,7 +119,7 @@ Public NotInheritable Class SilaWebShareRelay
             cloud = _contextCloud
             Return _context
         End If
-        Dim captured As SilaWebShareRelayContext = Nothing
+        Dim captured As VelratoWebShareRelayContext = Nothing
         Try
             If SilaCloudRuntime.IsOnline Then
                 cloud = True
@@ -150,7 +150,7 @@ Public NotInheritable Class SilaWebShareRelay
                         Catch ex As Exception When TypeOf ex Is System.IO.IOException OrElse TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is Security.Cryptography.CryptographicException
                             signed = fingerprint
                         End Try
-                        captured = New SilaWebShareRelayContext With {
+                        captured = New VelratoWebShareRelayContext With {
                             .ActivationCode = code,
                             .Fingerprint = If(signed = "", fingerprint, signed),
                             .LegacyFingerprint = fingerprint,
@@ -253,7 +253,7 @@ Public NotInheritable Class SilaWebShareRelay
         }
     End Function
 
-    Private Shared Function AttestOrigin(c As SqlConnection, http As HttpClient, context As SilaWebShareRelayContext,
+    Private Shared Function AttestOrigin(c As SqlConnection, http As HttpClient, context As VelratoWebShareRelayContext,
                                          identity As JObject, hash As String, generation As Long) As RelayAnswer
         ' Cloned so the shared identity object is not given a Generation on each loop pass.
         Dim payload = DirectCast(identity.DeepClone(), JObject)
@@ -261,8 +261,8 @@ Public NotInheritable Class SilaWebShareRelay
         Return Send(http, context, HttpMethod.Post, "v1/web/shares/" & hash & "/origin", Function() JsonContent(payload.ToString(Formatting.None)), Nothing)
     End Function
 
-    Public Shared Function ReadSettings(cs As String) As SilaWebShareRelaySettings
-        Dim s As New SilaWebShareRelaySettings
+    Public Shared Function ReadSettings(cs As String) As VelratoWebShareRelaySettings
+        Dim s As New VelratoWebShareRelaySettings
         Using c As New SqlConnection(cs)
             c.Open()
             If Not IsInstalled(c) Then
@@ -445,7 +445,7 @@ Public NotInheritable Class SilaWebShareRelay
         End Using
     End Sub
 
-    Private Shared Function PushRow(c As SqlConnection, http As HttpClient, context As SilaWebShareRelayContext, row As DataRow, lines As List(Of DataRow)) As Outcome
+    Private Shared Function PushRow(c As SqlConnection, http As HttpClient, context As VelratoWebShareRelayContext, row As DataRow, lines As List(Of DataRow)) As Outcome
         Dim id = CLng(row("ShareLinkID"))
         Dim hash = Convert.ToString(row("TokenHash"), Globalization.CultureInfo.InvariantCulture).Trim().ToLowerInvariant()
         Dim state = Convert.ToString(row("RelayState"), Globalization.CultureInfo.InvariantCulture)
@@ -565,7 +565,7 @@ Public NotInheritable Class SilaWebShareRelay
         Return Outcome.StopCycle
     End Function
 
-    Private Shared Sub UploadLogo(c As SqlConnection, http As HttpClient, context As SilaWebShareRelayContext, logoHash As String)
+    Private Shared Sub UploadLogo(c As SqlConnection, http As HttpClient, context As VelratoWebShareRelayContext, logoHash As String)
         SyncLock LogosSent
             If LogosSent.Contains(logoHash) Then Return
         End SyncLock
@@ -587,7 +587,7 @@ Public NotInheritable Class SilaWebShareRelay
         End If
     End Sub
 
-    Private Shared Function PullViews(c As SqlConnection, http As HttpClient, context As SilaWebShareRelayContext) As Boolean
+    Private Shared Function PullViews(c As SqlConnection, http As HttpClient, context As VelratoWebShareRelayContext) As Boolean
         ' Set before the request, so even a failed pull waits the full interval.
         _nextViewsUtc = NowUtc().AddSeconds(ViewsEverySeconds)
         Dim after As Long = CLng(Scalar(c, "SELECT ShareRelayViewCursor FROM sila_web.Settings WHERE Id=1"))
@@ -746,7 +746,7 @@ Public NotInheritable Class SilaWebShareRelay
         Return Convert.ToString(row(column), Globalization.CultureInfo.InvariantCulture)
     End Function
 
-    Private Shared Function PullLineRequests(c As SqlConnection, http As HttpClient, context As SilaWebShareRelayContext, deadline As Date) As Boolean
+    Private Shared Function PullLineRequests(c As SqlConnection, http As HttpClient, context As VelratoWebShareRelayContext, deadline As Date) As Boolean
         Dim requests = Send(http, context, HttpMethod.Get, "v1/web/shares/line-requests", Nothing, Nothing)
         ' A bare 404 means the server has no line-request endpoint, which is not treated as a
         ' failure.
@@ -775,7 +775,7 @@ Public NotInheritable Class SilaWebShareRelay
         Return True
     End Function
 
-    Private Shared Function UploadLineDocument(c As SqlConnection, http As HttpClient, context As SilaWebShareRelayContext, hash As String, row As Integer) As Boolean
+    Private Shared Function UploadLineDocument(c As SqlConnection, http As HttpClient, context As VelratoWebShareRelayContext, hash As String, row As Integer) As Boolean
         Try
             ' Runs first and ignores the result. Error 51481 means the request is not handled,
             ' and any other SQL error escapes to Sync.
@@ -828,7 +828,7 @@ Public NotInheritable Class SilaWebShareRelay
     ''' is passed as a factory because the content is disposed with each request and cannot be
     ''' sent twice.
     ''' </summary>
-    Private Shared Function Send(http As HttpClient, context As SilaWebShareRelayContext, method As HttpMethod, route As String, body As Func(Of HttpContent), sha256 As String) As RelayAnswer
+    Private Shared Function Send(http As HttpClient, context As VelratoWebShareRelayContext, method As HttpMethod, route As String, body As Func(Of HttpContent), sha256 As String) As RelayAnswer
         Dim retried As Boolean = False
         Dim pauses As Integer = 0
         Do
@@ -900,7 +900,7 @@ Public NotInheritable Class SilaWebShareRelay
         If wait > TimeSpan.Zero Then Threading.Thread.Sleep(wait)
     End Sub
 
-    Private Shared Function SessionToken(http As HttpClient, context As SilaWebShareRelayContext, Optional cancellation As Threading.CancellationToken = Nothing) As String
+    Private Shared Function SessionToken(http As HttpClient, context As VelratoWebShareRelayContext, Optional cancellation As Threading.CancellationToken = Nothing) As String
         ' ServiceUrl is part of the key, so pointing the device at another server forces a new
         ' session.
         Dim key = context.ActivationCode & "|" & context.Fingerprint & "|" & context.ServiceUrl
@@ -1003,7 +1003,7 @@ Public NotInheritable Class SilaWebShareRelay
         End Try
     End Function
 
-    Private Shared Function SendBroker(http As HttpClient, context As SilaWebShareRelayContext, method As HttpMethod, route As String,
+    Private Shared Function SendBroker(http As HttpClient, context As VelratoWebShareRelayContext, method As HttpMethod, route As String,
                                       body As Func(Of HttpContent), cancellation As Threading.CancellationToken) As RelayAnswer
         Dim retried As Boolean = False
         Dim pauses As Integer = 0

@@ -15,14 +15,14 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     Public Shared Function ResolveIndividualSource(
         preparedSourceKind As String,
         preparedSourceId As String,
-        recipientAccountId As Long) As SilaWhatsAppIndividualSourceIdentity
+        recipientAccountId As Long) As VelratoWhatsAppIndividualSourceIdentity
         ' A prepared source kind wins even when its id is blank. Otherwise the source is the
         ' center itself, keyed by the account id in invariant form, so 42 gives "42".
         Dim sourceKind = If(preparedSourceKind, String.Empty).Trim()
         If sourceKind.Length > 0 Then
-            Return New SilaWhatsAppIndividualSourceIdentity(sourceKind, If(preparedSourceId, String.Empty).Trim())
+            Return New VelratoWhatsAppIndividualSourceIdentity(sourceKind, If(preparedSourceId, String.Empty).Trim())
         End If
-        Return New SilaWhatsAppIndividualSourceIdentity(
+        Return New VelratoWhatsAppIndividualSourceIdentity(
             "WhatsAppCenter",
             recipientAccountId.ToString(CultureInfo.InvariantCulture))
     End Function
@@ -82,16 +82,16 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     End Function
 
     Friend Shared Function AddManualRecipient(
-        existing As IEnumerable(Of SilaWhatsAppImportRow),
+        existing As IEnumerable(Of VelratoWhatsAppImportRow),
         name As String,
         phone As String,
-        consentStatus As String) As List(Of SilaWhatsAppImportRow)
+        consentStatus As String) As List(Of VelratoWhatsAppImportRow)
         ' Existing rows are copied, so the caller's rows are never changed. Null entries are
         ' dropped.
-        Dim rows As New List(Of SilaWhatsAppImportRow)(If(existing, Enumerable.Empty(Of SilaWhatsAppImportRow)()).Where(Function(item) item IsNot Nothing).[Select](Function(item) CopyImportRow(item)))
+        Dim rows As New List(Of VelratoWhatsAppImportRow)(If(existing, Enumerable.Empty(Of VelratoWhatsAppImportRow)()).Where(Function(item) item IsNot Nothing).[Select](Function(item) CopyImportRow(item)))
         ' A blank consent is stored as "Unknown".
         Dim safeConsent = If(String.IsNullOrWhiteSpace(consentStatus), "Unknown", consentStatus.Trim())
-        Dim candidate As New SilaWhatsAppImportRow() With {
+        Dim candidate As New VelratoWhatsAppImportRow() With {
             .Name = If(name, String.Empty).Trim(),
             .OriginalPhone = If(phone, String.Empty).Trim(),
             .ImportedConsentStatus = safeConsent,
@@ -126,11 +126,11 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     End Function
 
     Public Shared Function AddManualRecipient(
-        existing As IEnumerable(Of SilaWhatsAppImportRow),
+        existing As IEnumerable(Of VelratoWhatsAppImportRow),
         name As String,
         phone As String,
-        consentReader As Func(Of String, Long, String)) As SilaWhatsAppImportResult
-        Dim input As New SilaWhatsAppImportInput() With {
+        consentReader As Func(Of String, Long, String)) As VelratoWhatsAppImportResult
+        Dim input As New VelratoWhatsAppImportInput() With {
             .AccountId = 0,
             .Name = name,
             .Phone = phone,
@@ -142,14 +142,14 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     End Function
 
     Public Shared Function AddManualRecipient(
-        existing As IEnumerable(Of SilaWhatsAppImportRow),
+        existing As IEnumerable(Of VelratoWhatsAppImportRow),
         name As String,
         phone As String,
         accountId As Long,
-        consentReader As Func(Of String, Long, String)) As SilaWhatsAppImportResult
+        consentReader As Func(Of String, Long, String)) As VelratoWhatsAppImportResult
         ' Negative account ids are refused; 0 is allowed.
         If accountId < 0 Then Throw New ArgumentOutOfRangeException(NameOf(accountId))
-        Dim input As New SilaWhatsAppImportInput() With {
+        Dim input As New VelratoWhatsAppImportInput() With {
             .AccountId = accountId,
             .Name = name,
             .Phone = phone,
@@ -160,13 +160,13 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     End Function
 
     Public Shared Function AddManualRecipient(
-        existing As IEnumerable(Of SilaWhatsAppImportRow),
+        existing As IEnumerable(Of VelratoWhatsAppImportRow),
         name As String,
         phone As String,
-        accountId As Long) As SilaWhatsAppImportResult
+        accountId As Long) As VelratoWhatsAppImportResult
         If accountId < 0 Then Throw New ArgumentOutOfRangeException(NameOf(accountId))
         ' ConsentStatus is not set here, so it keeps whatever default the input type gives.
-        Dim input As New SilaWhatsAppImportInput() With {
+        Dim input As New VelratoWhatsAppImportInput() With {
             .AccountId = accountId,
             .Name = name,
             .Phone = phone,
@@ -183,7 +183,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     Public Shared Function EvaluateAccess(
         authenticatedUserNumber As Long,
         hasEntitlement As Boolean,
-        hasBarWhatsAppPermission As Boolean) As SilaWhatsAppCenterAccessResult
+        hasBarWhatsAppPermission As Boolean) As VelratoWhatsAppCenterAccessResult
         ' Negative numbers mean no signed-in user, while 0 passes. The checks run in this order
         ' and the first failure decides the code, so even user 0 still needs the entitlement and
         ' the permission.
@@ -196,7 +196,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         If Not hasBarWhatsAppPermission Then
             Return Denied("WA_PERMISSION_DENIED", "لا تتوفر لديك صلاحية استخدام واتساب.")
         End If
-        Return New SilaWhatsAppCenterAccessResult With {.Allowed = True, .DiagnosticCode = String.Empty, .UserMessageArabic = String.Empty}
+        Return New VelratoWhatsAppCenterAccessResult With {.Allowed = True, .DiagnosticCode = String.Empty, .UserMessageArabic = String.Empty}
     End Function
 
     Public Shared Function NormalizePhone(countryCode As String, mobile As String) As String
@@ -282,14 +282,14 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     End Function
 
     Friend Shared Function PrepareImport(
-        inputs As IEnumerable(Of SilaWhatsAppImportInput)) As List(Of SilaWhatsAppImportRow)
-        Dim rows As New List(Of SilaWhatsAppImportRow)()
+        inputs As IEnumerable(Of VelratoWhatsAppImportInput)) As List(Of VelratoWhatsAppImportRow)
+        Dim rows As New List(Of VelratoWhatsAppImportRow)()
         Dim seen As New HashSet(Of String)(StringComparer.Ordinal)
         ' Null inputs yield an empty list. Null items become blank rows that go through the same
         ' checks.
         If inputs Is Nothing Then Return rows
         For Each item In inputs
-            Dim row As New SilaWhatsAppImportRow() With {
+            Dim row As New VelratoWhatsAppImportRow() With {
                 .AccountId = If(item Is Nothing, 0, item.AccountId),
                 .Name = If(item Is Nothing, String.Empty, If(item.Name, String.Empty).Trim()),
                 .OriginalPhone = If(item Is Nothing, String.Empty, If(item.Phone, String.Empty).Trim()),
@@ -317,23 +317,23 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     End Function
 
     Public Shared Function ApplyImport(
-        existing As IEnumerable(Of SilaWhatsAppImportRow),
-        inputs As IEnumerable(Of SilaWhatsAppImportInput),
+        existing As IEnumerable(Of VelratoWhatsAppImportRow),
+        inputs As IEnumerable(Of VelratoWhatsAppImportInput),
         mode As SilaWhatsAppImportMode,
-        consentReader As Func(Of String, Long, String)) As SilaWhatsAppImportResult
+        consentReader As Func(Of String, Long, String)) As VelratoWhatsAppImportResult
         Return ApplyImport(existing, inputs, mode)
     End Function
 
     Public Shared Function ApplyImport(
-        existing As IEnumerable(Of SilaWhatsAppImportRow),
-        inputs As IEnumerable(Of SilaWhatsAppImportInput),
-        mode As SilaWhatsAppImportMode) As SilaWhatsAppImportResult
+        existing As IEnumerable(Of VelratoWhatsAppImportRow),
+        inputs As IEnumerable(Of VelratoWhatsAppImportInput),
+        mode As SilaWhatsAppImportMode) As VelratoWhatsAppImportResult
         ' Only Merge and Replace are accepted. Replace ignores existing rows entirely.
         If mode <> SilaWhatsAppImportMode.Merge AndAlso mode <> SilaWhatsAppImportMode.Replace Then
             Throw New ArgumentOutOfRangeException(NameOf(mode))
         End If
 
-        Dim result As New SilaWhatsAppImportResult()
+        Dim result As New VelratoWhatsAppImportResult()
         Dim seen As New HashSet(Of String)(StringComparer.Ordinal)
         ' Existing rows are copied and re-checked first. Because deduplication is first-wins, an
         ' existing row beats a new input with the same number.
@@ -370,8 +370,8 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
             Next
         End If
 
-        For Each item In If(inputs, Enumerable.Empty(Of SilaWhatsAppImportInput)())
-            Dim row As New SilaWhatsAppImportRow() With {
+        For Each item In If(inputs, Enumerable.Empty(Of VelratoWhatsAppImportInput)())
+            Dim row As New VelratoWhatsAppImportRow() With {
                 .AccountId = If(item Is Nothing, 0, item.AccountId),
                 .Name = If(item Is Nothing, String.Empty, If(item.Name, String.Empty).Trim()),
                 .OriginalPhone = If(item Is Nothing, String.Empty, If(item.Phone, String.Empty).Trim()),
@@ -397,9 +397,9 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         Return result
     End Function
 
-    Public Shared Function RemoveSelectedRecipients(rows As IEnumerable(Of SilaWhatsAppImportRow)) As List(Of SilaWhatsAppImportRow)
-        Dim retained As New List(Of SilaWhatsAppImportRow)()
-        For Each row In If(rows, Enumerable.Empty(Of SilaWhatsAppImportRow)())
+    Public Shared Function RemoveSelectedRecipients(rows As IEnumerable(Of VelratoWhatsAppImportRow)) As List(Of VelratoWhatsAppImportRow)
+        Dim retained As New List(Of VelratoWhatsAppImportRow)()
+        For Each row In If(rows, Enumerable.Empty(Of VelratoWhatsAppImportRow)())
             ' Null rows are dropped. Selected rows are removed whatever their eligibility, and the
             ' rows kept are copies.
             If row Is Nothing OrElse Not row.Selected Then
@@ -409,10 +409,10 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         Return retained
     End Function
 
-    Public Shared Function BuildBatchCounters(summary As SilaWhatsAppBatchSummary) As SilaWhatsAppBatchCounters
+    Public Shared Function BuildBatchCounters(summary As VelratoWhatsAppBatchSummary) As VelratoWhatsAppBatchCounters
         ' A null summary yields a fresh counters object, not Nothing.
-        If summary Is Nothing Then Return New SilaWhatsAppBatchCounters()
-        Return New SilaWhatsAppBatchCounters() With {
+        If summary Is Nothing Then Return New VelratoWhatsAppBatchCounters()
+        Return New VelratoWhatsAppBatchCounters() With {
             .TotalCount = summary.TotalCount,
             .PendingCount = summary.PendingCount,
             .ClaimedCount = summary.ClaimedCount,
@@ -426,8 +426,8 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     End Function
 
     Public Shared Function ApplyPhoneVerificationState(
-        row As SilaWhatsAppImportRow,
-        state As SilaWhatsAppPhoneVerificationState) As SilaWhatsAppImportRow
+        row As VelratoWhatsAppImportRow,
+        state As SilaWhatsAppPhoneVerificationState) As VelratoWhatsAppImportRow
         If row Is Nothing Then Throw New ArgumentNullException(NameOf(row))
         Dim updated = CopyImportRow(row)
         updated.PhoneVerificationState = state
@@ -448,11 +448,11 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     End Function
 
     Public Shared Function ValidateBatchVerification(
-        rows As IEnumerable(Of SilaWhatsAppImportRow),
+        rows As IEnumerable(Of VelratoWhatsAppImportRow),
         validateNumbers As Boolean) As String
         ' An empty result means the batch may proceed. With validation off it always does.
         If Not validateNumbers Then Return String.Empty
-        For Each row In If(rows, Enumerable.Empty(Of SilaWhatsAppImportRow)())
+        For Each row In If(rows, Enumerable.Empty(Of VelratoWhatsAppImportRow)())
             If row Is Nothing OrElse Not row.Selected OrElse Not row.IsEligible Then Continue For
             ' Only selected, eligible rows are checked, and the first failing row decides the
             ' code. A state other than the three named ones reports that verification is required.
@@ -489,8 +489,8 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     End Function
 
     Public Shared Function CanApplyBulkVerificationResult(
-        expectedRow As SilaWhatsAppImportRow,
-        currentRow As SilaWhatsAppImportRow,
+        expectedRow As VelratoWhatsAppImportRow,
+        currentRow As VelratoWhatsAppImportRow,
         expectedGeneration As Long,
         currentGeneration As Long,
         isClosing As Boolean) As Boolean
@@ -585,15 +585,15 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     End Function
 
     Public Shared Function BuildBatchFingerprint(
-        rows As IEnumerable(Of SilaWhatsAppImportRow),
+        rows As IEnumerable(Of VelratoWhatsAppImportRow),
         messageText As String,
         attachment As SilaWhatsAppOutboxAttachment,
-        options As SilaWhatsAppBatchOptions) As String
+        options As VelratoWhatsAppBatchOptions) As String
         If options Is Nothing Then Throw New ArgumentNullException(NameOf(options))
 
         ' Only selected, eligible rows count, in their given order. Reordering them changes the
         ' fingerprint; editing unselected or excluded rows does not.
-        Dim sendable = If(rows, Enumerable.Empty(Of SilaWhatsAppImportRow)()) _
+        Dim sendable = If(rows, Enumerable.Empty(Of VelratoWhatsAppImportRow)()) _
             .Where(Function(row) row IsNot Nothing AndAlso row.Selected AndAlso row.IsEligible) _
             .ToList()
         Using stream As New MemoryStream()
@@ -674,13 +674,13 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     End Function
 
     Public Shared Function BuildSafeExportRows(
-        rows As IEnumerable(Of SilaWhatsAppImportRow)) As List(Of SilaWhatsAppSafeExportRow)
-        Dim exportRows As New List(Of SilaWhatsAppSafeExportRow)()
+        rows As IEnumerable(Of VelratoWhatsAppImportRow)) As List(Of VelratoWhatsAppSafeExportRow)
+        Dim exportRows As New List(Of VelratoWhatsAppSafeExportRow)()
         ' Only the listed fields are exported; phone as typed, account id, consent and exclusion
         ' reason are left out.
-        For Each row In If(rows, Enumerable.Empty(Of SilaWhatsAppImportRow)())
+        For Each row In If(rows, Enumerable.Empty(Of VelratoWhatsAppImportRow)())
             If row IsNot Nothing Then
-                exportRows.Add(New SilaWhatsAppSafeExportRow() With {
+                exportRows.Add(New VelratoWhatsAppSafeExportRow() With {
                     .Name = If(row.Name, String.Empty),
                     .E164 = If(row.RecipientE164, String.Empty),
                     .Eligibility = row.IsEligible,
@@ -695,11 +695,11 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     End Function
 
     Public Shared Function BuildBatchPreview(
-        command As SilaWhatsAppCommandPreview,
-        summary As SilaWhatsAppBatchSummary,
-        rows As IEnumerable(Of SilaWhatsAppImportRow),
-        options As SilaWhatsAppBatchOptions,
-        sampleLimit As Integer) As SilaWhatsAppBatchPreviewModel
+        command As VelratoWhatsAppCommandPreview,
+        summary As VelratoWhatsAppBatchSummary,
+        rows As IEnumerable(Of VelratoWhatsAppImportRow),
+        options As VelratoWhatsAppBatchOptions,
+        sampleLimit As Integer) As VelratoWhatsAppBatchPreviewModel
         If command Is Nothing OrElse command.CommandId = Guid.Empty Then
             Throw New ArgumentException("WA_PREVIEW_REQUIRED", NameOf(command))
         End If
@@ -707,7 +707,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         If sampleLimit < 0 Then Throw New ArgumentOutOfRangeException(NameOf(sampleLimit))
 
         Dim samples As New List(Of SilaWhatsAppBatchPreviewRecipient)()
-        For Each row In If(rows, Enumerable.Empty(Of SilaWhatsAppImportRow)())
+        For Each row In If(rows, Enumerable.Empty(Of VelratoWhatsAppImportRow)())
             If row Is Nothing OrElse Not row.Selected OrElse Not row.IsEligible Then Continue For
             ' Samples are the first selected, eligible rows, up to sampleLimit. Skipped rows do
             ' not use up the limit, and a limit of 0 gives no samples.
@@ -715,7 +715,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
             samples.Add(New SilaWhatsAppBatchPreviewRecipient(row.Name, row.RecipientE164))
         Next
 
-        Return New SilaWhatsAppBatchPreviewModel(
+        Return New VelratoWhatsAppBatchPreviewModel(
             command.CommandId,
             command.MessageText,
             command.AttachmentIdentity,
@@ -725,13 +725,13 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     End Function
 
     Public Shared Function BuildBatchPreview(
-        command As SilaWhatsAppBatchCommandPreview,
+        command As VelratoWhatsAppBatchCommandPreview,
         messageText As String,
         attachmentIdentity As String,
-        summary As SilaWhatsAppBatchSummary,
-        rows As IEnumerable(Of SilaWhatsAppImportRow),
-        options As SilaWhatsAppBatchOptions,
-        sampleLimit As Integer) As SilaWhatsAppBatchPreviewModel
+        summary As VelratoWhatsAppBatchSummary,
+        rows As IEnumerable(Of VelratoWhatsAppImportRow),
+        options As VelratoWhatsAppBatchOptions,
+        sampleLimit As Integer) As VelratoWhatsAppBatchPreviewModel
         If command Is Nothing OrElse command.CommandId = Guid.Empty Then
             Throw New ArgumentException("WA_PREVIEW_REQUIRED", NameOf(command))
         End If
@@ -743,13 +743,13 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         If sampleLimit < 0 Then Throw New ArgumentOutOfRangeException(NameOf(sampleLimit))
 
         Dim samples As New List(Of SilaWhatsAppBatchPreviewRecipient)()
-        For Each row In If(rows, Enumerable.Empty(Of SilaWhatsAppImportRow)())
+        For Each row In If(rows, Enumerable.Empty(Of VelratoWhatsAppImportRow)())
             If row Is Nothing OrElse Not row.Selected OrElse Not row.IsEligible Then Continue For
             If samples.Count >= sampleLimit Then Exit For
             samples.Add(New SilaWhatsAppBatchPreviewRecipient(row.Name, row.RecipientE164))
         Next
 
-        Return New SilaWhatsAppBatchPreviewModel(
+        Return New VelratoWhatsAppBatchPreviewModel(
             command.CommandId,
             If(messageText, String.Empty),
             If(attachmentIdentity, String.Empty),
@@ -777,7 +777,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         End Select
     End Function
 
-    Public Shared Function BuildReviewSummary(rows As IEnumerable(Of SilaWhatsAppImportRow)) As SilaWhatsAppBulkReviewSummary
+    Public Shared Function BuildReviewSummary(rows As IEnumerable(Of VelratoWhatsAppImportRow)) As VelratoWhatsAppBulkReviewSummary
         Dim total As Integer
         Dim eligibleSelected As Integer
         If rows IsNot Nothing Then
@@ -788,7 +788,7 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
                 If row IsNot Nothing AndAlso row.IsEligible AndAlso row.Selected Then eligibleSelected += 1
             Next
         End If
-        Return New SilaWhatsAppBulkReviewSummary() With {
+        Return New VelratoWhatsAppBulkReviewSummary() With {
             .EligibleSelectedCount = eligibleSelected,
             .ExcludedOrUnselectedCount = total - eligibleSelected,
             .RequiresExplicitConfirmation = eligibleSelected > 0
@@ -918,9 +918,9 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         End Select
     End Function
 
-    Public Shared Function CreateNewRuleDraft() As SilaWhatsAppAutomationRuleDraft
+    Public Shared Function CreateNewRuleDraft() As VelratoWhatsAppAutomationRuleDraft
         ' New rules start disabled.
-        Return New SilaWhatsAppAutomationRuleDraft() With {.IsEnabled = False}
+        Return New VelratoWhatsAppAutomationRuleDraft() With {.IsEnabled = False}
     End Function
 
     Public Shared Function JobStatusText(status As SilaWhatsAppJobStatus) As String
@@ -967,15 +967,15 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         End Try
     End Function
 
-    Private Shared Function Denied(code As String, message As String) As SilaWhatsAppCenterAccessResult
-        Return New SilaWhatsAppCenterAccessResult With {.Allowed = False, .DiagnosticCode = code, .UserMessageArabic = message}
+    Private Shared Function Denied(code As String, message As String) As VelratoWhatsAppCenterAccessResult
+        Return New VelratoWhatsAppCenterAccessResult With {.Allowed = False, .DiagnosticCode = code, .UserMessageArabic = message}
     End Function
 
     ''' <summary>
     ''' This marks the row and records it as rejected. Callers continue past it, so the row never
     ''' also reaches Rows.
     ''' </summary>
-    Private Shared Sub Reject(row As SilaWhatsAppImportRow, reason As String, result As SilaWhatsAppImportResult)
+    Private Shared Sub Reject(row As VelratoWhatsAppImportRow, reason As String, result As VelratoWhatsAppImportResult)
         row.IsEligible = False
         row.ExclusionReason = reason
         result.RejectedRows.Add(row)
@@ -985,8 +985,8 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     ''' Callers filter out nulls before calling this. A property added to the row type must also be
     ''' added here, or it is lost on every merge, removal and verification update.
     ''' </summary>
-    Private Shared Function CopyImportRow(source As SilaWhatsAppImportRow) As SilaWhatsAppImportRow
-        Return New SilaWhatsAppImportRow() With {
+    Private Shared Function CopyImportRow(source As VelratoWhatsAppImportRow) As VelratoWhatsAppImportRow
+        Return New VelratoWhatsAppImportRow() With {
             .ImportRowId = source.ImportRowId,
             .AccountId = source.AccountId,
             .Name = source.Name,

@@ -34,37 +34,37 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
     Private ReadOnly _authenticatedUserNumber As Long
     Private ReadOnly _deviceFingerprint As String
     Private ReadOnly _provider As ISilaWhatsAppProvider
-    Private ReadOnly _keyStore As SilaWhatsAppSessionKeyStore
+    Private ReadOnly _keyStore As VelratoWhatsAppSessionKeyStore
     Private ReadOnly _repository As SilaWhatsAppQueueRepository
-    Private ReadOnly _centerRepository As SilaWhatsAppCenterRepository
+    Private ReadOnly _centerRepository As VelratoWhatsAppCenterRepository
     Private ReadOnly _campaignStore As ISilaWhatsAppCampaignStore
     Private ReadOnly _recoveryPending As Func(Of Boolean)
     Private ReadOnly _authorization As SilaWhatsAppAuthenticatedAuthorizationPolicy
-    Private ReadOnly _worker As SilaWhatsAppQueueWorker
+    Private ReadOnly _worker As VelratoWhatsAppQueueWorker
     Private ReadOnly _workerLifecycle As SilaWhatsAppWorkerLifecycle
     Private ReadOnly _sessionCreateReservationKey As String
     Private ReadOnly _administrationCoordinator As ISilaWhatsAppAdministrationOperationCoordinator
-    Private ReadOnly _administration As SilaWhatsAppSessionAdministration
-    Private ReadOnly _resourceAuthorization As SilaWhatsAppResourceAuthorization
+    Private ReadOnly _administration As VelratoWhatsAppSessionAdministration
+    Private ReadOnly _resourceAuthorization As VelratoWhatsAppResourceAuthorization
 
     Friend Sub New(connectionString As String,
                    authenticatedUserNumber As Long,
                    databaseIdentity As String,
                    deviceFingerprint As String,
                    provider As ISilaWhatsAppProvider,
-                   keyStore As SilaWhatsAppSessionKeyStore,
+                   keyStore As VelratoWhatsAppSessionKeyStore,
                    repository As SilaWhatsAppQueueRepository,
                    authorization As SilaWhatsAppAuthenticatedAuthorizationPolicy,
                    Optional campaignStore As ISilaWhatsAppCampaignStore = Nothing,
                    Optional recoveryPending As Func(Of Boolean) = Nothing,
-                   Optional resourceAuthorization As SilaWhatsAppResourceAuthorization = Nothing)
+                   Optional resourceAuthorization As VelratoWhatsAppResourceAuthorization = Nothing)
         _connectionString = connectionString
         _authenticatedUserNumber = authenticatedUserNumber
         _deviceFingerprint = deviceFingerprint
         _provider = provider
         _keyStore = keyStore
         _repository = repository
-        _centerRepository = New SilaWhatsAppCenterRepository(connectionString)
+        _centerRepository = New VelratoWhatsAppCenterRepository(connectionString)
         _authorization = authorization
         _resourceAuthorization = resourceAuthorization
         _campaignStore = If(campaignStore, New SilaWhatsAppCampaignRepository(connectionString, authorization))
@@ -92,7 +92,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
         Dim keyResolver As New SilaWhatsAppProtectedSessionKeyResolver(
             keyStore,
             TryCast(provider, ISilaWhatsAppRoutingCredentialProvider))
-        _worker = New SilaWhatsAppQueueWorker(repository, provider, authorization, authenticatedUserNumber,
+        _worker = New VelratoWhatsAppQueueWorker(repository, provider, authorization, authenticatedUserNumber,
                                               New SilaWhatsAppSystemClock(),
                                               New SilaWhatsAppSystemRandom(),
                                               New SilaWhatsAppSystemDelay(),
@@ -156,7 +156,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
         End Get
     End Property
 
-    Friend ReadOnly Property SessionKeyStore As SilaWhatsAppSessionKeyStore
+    Friend ReadOnly Property SessionKeyStore As VelratoWhatsAppSessionKeyStore
         Get
             Return _keyStore
         End Get
@@ -269,7 +269,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
             })
     End Function
 
-    Friend Function CreateBatch(options As SilaWhatsAppBatchOptions,
+    Friend Function CreateBatch(options As VelratoWhatsAppBatchOptions,
                                 recipients As IReadOnlyList(Of SilaWhatsAppBatchRecipient),
                                 message As String,
                                 sourceKind As String,
@@ -321,7 +321,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
         Return identity
     End Function
 
-    Friend Function GetBatch(batchId As Guid) As SilaWhatsAppBatchSummary
+    Friend Function GetBatch(batchId As Guid) As VelratoWhatsAppBatchSummary
         ' Reads here are gated by mutation rights, not admin rights, so a user who cannot
         ' enqueue cannot see campaigns or the queue either.
         EnsureMutationAccess()
@@ -363,19 +363,19 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
         Return _centerRepository.ReadConsent(recipient, accountId)
     End Function
 
-    Friend Function ReadConsents() As IReadOnlyList(Of SilaWhatsAppConsentSummary)
+    Friend Function ReadConsents() As IReadOnlyList(Of VelratoWhatsAppConsentSummary)
         ' Consents, templates, rules and dispatchers require admin rights, a stricter check
         ' than the queue reads.
         EnsureAdministratorAccess()
         Return _centerRepository.ReadConsents()
     End Function
 
-    Friend Function ReadConsentDetails(recipient As String, accountId As Long) As SilaWhatsAppConsentSummary
+    Friend Function ReadConsentDetails(recipient As String, accountId As Long) As VelratoWhatsAppConsentSummary
         EnsureAdministratorAccess()
         Return _centerRepository.ReadConsentDetails(recipient, accountId)
     End Function
 
-    Friend Function SaveConsent(update As SilaWhatsAppConsentUpdate) As SilaWhatsAppConsentSummary
+    Friend Function SaveConsent(update As VelratoWhatsAppConsentUpdate) As VelratoWhatsAppConsentSummary
         EnsureAdministratorAccess()
         Return _centerRepository.SaveConsent(update, _authenticatedUserNumber)
     End Function
@@ -395,12 +395,12 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
         Return _centerRepository.ReadQueue(statusIndex)
     End Function
 
-    Friend Function ReadQueueDetail(outboxId As Long) As SilaWhatsAppQueueDetailSummary
+    Friend Function ReadQueueDetail(outboxId As Long) As VelratoWhatsAppQueueDetailSummary
         EnsureMutationAccess()
         Return _centerRepository.ReadQueueDetail(outboxId)
     End Function
 
-    Friend Function ReadOutboxEvents(outboxId As Long) As IReadOnlyList(Of SilaWhatsAppOutboxEventSummary)
+    Friend Function ReadOutboxEvents(outboxId As Long) As IReadOnlyList(Of VelratoWhatsAppOutboxEventSummary)
         EnsureMutationAccess()
         Return _centerRepository.ReadOutboxEvents(outboxId)
     End Function
@@ -455,7 +455,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
 
     Public Function FindUnboundRemoteSessionAsync(phoneNumber As String,
                                                   cancellationToken As CancellationToken) _
-                                             As Task(Of SilaWhatsAppRemoteSessionSummary)
+                                             As Task(Of VelratoWhatsAppRemoteSessionSummary)
         Return _administration.FindUnboundRemoteSessionAsync(
             _authenticatedUserNumber,
             phoneNumber,
@@ -479,7 +479,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
     ''' failure throws its own code.
     ''' </summary>
     Private Function RequireCreateOperationState(
-            Optional operation As SilaWhatsAppResourceAuthorization = Nothing) _
+            Optional operation As VelratoWhatsAppResourceAuthorization = Nothing) _
             As SilaWhatsAppCenterDeviceState
         If operation IsNot Nothing Then operation.EnsureCurrent()
         EnsureAdministratorAccess()
@@ -507,7 +507,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
     ''' record. The exception is raised later, in ValidateCreateAssociationAfterRemote.
     ''' </summary>
     Private Function ValidateCreateStateAfterRemote(before As SilaWhatsAppCenterDeviceState,
-                                                    Optional operation As SilaWhatsAppResourceAuthorization = Nothing) _
+                                                    Optional operation As VelratoWhatsAppResourceAuthorization = Nothing) _
                                                As Exception
         Try
             Dim current = RequireCreateOperationState(operation)
@@ -525,7 +525,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
     ''' ValidateCreateStateAfterRemote aborts here, before anything is written.
     ''' </summary>
     Private Sub ValidateCreateAssociationAfterRemote(before As SilaWhatsAppCenterDeviceState,
-                                                     details As SilaWhatsAppSessionDetails,
+                                                     details As VelratoWhatsAppSessionDetails,
                                                      postProviderFailure As Exception)
         If postProviderFailure IsNot Nothing Then Throw New InvalidOperationException("WA_ADMIN_STATE_CHANGED")
         EnsureAdministratorAccess()
@@ -586,7 +586,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
     Private Shared Function IsExactCreateAssociation(
             before As SilaWhatsAppCenterDeviceState,
             current As SilaWhatsAppCenterDeviceState,
-            details As SilaWhatsAppSessionDetails,
+            details As VelratoWhatsAppSessionDetails,
             expectedUser As Long) As Boolean
         Return current IsNot Nothing AndAlso current.Exists AndAlso current.IsEnabled AndAlso
                current.DeviceConfigId = before.DeviceConfigId AndAlso current.Mode = before.Mode AndAlso
@@ -667,13 +667,13 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
 
     Public Function PreviewLinkSessionAsync(pastedText As String,
                                             cancellationToken As CancellationToken) _
-                                       As Task(Of SilaWhatsAppSessionLinkPreview)
+                                       As Task(Of VelratoWhatsAppSessionLinkPreview)
         Return _administration.PreviewLinkAsync(_authenticatedUserNumber, pastedText, cancellationToken)
     End Function
 
-    Public Function LinkSessionAsync(preview As SilaWhatsAppSessionLinkPreview,
+    Public Function LinkSessionAsync(preview As VelratoWhatsAppSessionLinkPreview,
                                      cancellationToken As CancellationToken) _
-                                As Task(Of SilaWhatsAppSessionLinkResult)
+                                As Task(Of VelratoWhatsAppSessionLinkResult)
         Return _administration.LinkAsync(_authenticatedUserNumber, preview, cancellationToken)
     End Function
 
@@ -694,7 +694,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
     End Function
 
     Public Function CompletePendingDeletionAsync(cancellationToken As CancellationToken) _
-                                            As Task(Of SilaWhatsAppPendingDeletionResult)
+                                            As Task(Of VelratoWhatsAppPendingDeletionResult)
         Return _administration.CompletePendingDeletionAsync(_authenticatedUserNumber, cancellationToken)
     End Function
 
@@ -799,8 +799,8 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
     ''' <summary>
     ''' Copies field by field. The caller has already rejected Nothing options.
     ''' </summary>
-    Private Shared Function CopyBatchOptions(options As SilaWhatsAppBatchOptions) As SilaWhatsAppBatchOptions
-        Return New SilaWhatsAppBatchOptions() With {
+    Private Shared Function CopyBatchOptions(options As VelratoWhatsAppBatchOptions) As VelratoWhatsAppBatchOptions
+        Return New VelratoWhatsAppBatchOptions() With {
             .BatchId = options.BatchId,
             .ValidateNumbers = options.ValidateNumbers,
             .RetryDefiniteFailures = options.RetryDefiniteFailures,
@@ -838,13 +838,13 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
     ''' The resource operation is begun before waiting for the lease, so a change of resource
     ''' authorization during the wait is caught by EnsureCurrent.
     ''' </summary>
-    Public Async Function CreateSessionAsync(request As SilaWhatsAppSessionCreateRequest,
+    Public Async Function CreateSessionAsync(request As VelratoWhatsAppSessionCreateRequest,
                                              cancellationToken As CancellationToken) _
-                                        As Task(Of SilaWhatsAppSessionDetails)
+                                        As Task(Of VelratoWhatsAppSessionDetails)
         Dim resourceOperation = If(_resourceAuthorization Is Nothing,
                                    Nothing,
                                    _resourceAuthorization.BeginOperation())
-        Dim details As SilaWhatsAppSessionDetails = Nothing
+        Dim details As VelratoWhatsAppSessionDetails = Nothing
         Try
             Using lease = Await _administrationCoordinator.AcquireAsync(cancellationToken) _
                     .ConfigureAwait(False)
@@ -858,7 +858,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
                     _sessionCreateReservationKey,
                     Async Function()
                         Dim state = RequireCreateOperationState(resourceOperation)
-                        Dim created As SilaWhatsAppSessionDetails = Nothing
+                        Dim created As VelratoWhatsAppSessionDetails = Nothing
                         Try
                             created = Await SilaWhatsAppSessionCreatePreflight.ExecuteAsync(
                                 state.Exists,

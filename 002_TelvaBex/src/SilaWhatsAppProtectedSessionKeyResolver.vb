@@ -7,11 +7,11 @@ Friend NotInheritable Class SilaWhatsAppProtectedSessionKeyResolver
     Implements ISilaWhatsAppSessionApiKeyResolver
     Implements ISilaWhatsAppSessionRecoveryGate
 
-    Private ReadOnly _store As SilaWhatsAppSessionKeyStore
+    Private ReadOnly _store As VelratoWhatsAppSessionKeyStore
     Private ReadOnly _routing As ISilaWhatsAppRoutingCredentialProvider
 
     Public Sub New(
-        ByVal store As SilaWhatsAppSessionKeyStore,
+        ByVal store As VelratoWhatsAppSessionKeyStore,
         Optional ByVal routing As ISilaWhatsAppRoutingCredentialProvider = Nothing)
 
         If store Is Nothing Then Throw New ArgumentNullException(NameOf(store))

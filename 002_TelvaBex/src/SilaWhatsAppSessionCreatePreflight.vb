@@ -14,8 +14,8 @@ Public NotInheritable Class SilaWhatsAppSessionCreatePreflight
         sessionId As String,
         pendingRemoteSessionId As String,
         pendingLocalSessionId As String,
-        createRemote As Func(Of Task(Of SilaWhatsAppSessionDetails))
-    ) As Task(Of SilaWhatsAppSessionDetails)
+        createRemote As Func(Of Task(Of VelratoWhatsAppSessionDetails))
+    ) As Task(Of VelratoWhatsAppSessionDetails)
         If createRemote Is Nothing Then Throw New ArgumentNullException(NameOf(createRemote))
         If Not deviceExists Then Throw New InvalidOperationException("WA_DEVICE_STATE_MISSING")
         If Not String.IsNullOrWhiteSpace(sessionId) Then Throw New InvalidOperationException("WA_SESSION_ALREADY_EXISTS")

@@ -15,10 +15,10 @@ Public NotInheritable Class SilaWhatsAppSessionCreationOrchestrator
     ''' ownership.
     ''' </summary>
     Public Shared Async Function PersistAsync(
-        details As SilaWhatsAppSessionDetails,
+        details As VelratoWhatsAppSessionDetails,
         persistRecoveryMarkers As Action,
         saveLocalKey As Action(Of String, String),
-        associateAndClearMarkers As Action(Of SilaWhatsAppSessionDetails),
+        associateAndClearMarkers As Action(Of VelratoWhatsAppSessionDetails),
         deleteRemote As Func(Of String, Task),
         completeRemoteRecovery As Action(Of String),
         clearLocalKey As Action(Of String),

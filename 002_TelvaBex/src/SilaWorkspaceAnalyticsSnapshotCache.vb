@@ -118,7 +118,7 @@ Public NotInheritable Class SilaWorkspaceAnalyticsSnapshotCache
         Return builder.ToString()
     End Function
 
-    Public Shared Function BuildKey(moduleKey As String, resultKind As String, context As SilaWorkspaceModuleDashboardContext) As String
+    Public Shared Function BuildKey(moduleKey As String, resultKind As String, context As VelratoWorkspaceModuleDashboardContext) As String
 
         If context Is Nothing Then
             Return String.Empty
@@ -171,7 +171,7 @@ Public NotInheritable Class SilaWorkspaceAnalyticsSnapshotCache
 
     Private Shared Function BeginKey(moduleKey As String, resultKind As String) As StringBuilder
 
-        Dim sessionKey = SilaWorkspaceShortcutSessionKey.CaptureCurrent(Long.MinValue)
+        Dim sessionKey = VelratoWorkspaceShortcutSessionKey.CaptureCurrent(Long.MinValue)
         Dim builder As New StringBuilder(384)
         ' Prefixing the session identity keeps sessions from sharing entries. Without a session,
         ' the key starts at the module marker.

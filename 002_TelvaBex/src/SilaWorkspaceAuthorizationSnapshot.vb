@@ -18,7 +18,7 @@ End Class
 Public NotInheritable Class SilaWorkspaceAuthorizationSnapshot
 
     Friend Property PermissionEvaluator As Func(Of String, Boolean)
-    Friend Property SourceModule As SilaWorkspaceModuleDefinition
+    Friend Property SourceModule As VelratoWorkspaceModuleDefinition
     Public Property CapturedAt As Date = Date.Now
     Public Property ModuleKey As String = String.Empty
     Public Property ModuleAllowed As Boolean

@@ -6,13 +6,13 @@ Public NotInheritable Class SilaWorkspaceChartBindingDefinition
     Public Property ArgumentMember As String = "TrendArgument"
     Public Property ValueMember As String = "MetricValue"
     Public Property SeriesMember As String = String.Empty
-    Public Property ChartKind As SilaWorkspaceModuleChartKind = SilaWorkspaceModuleChartKind.Area
+    Public Property ChartKind As VelratoWorkspaceModuleChartKind = VelratoWorkspaceModuleChartKind.Area
     Public Property DrilldownKey As String = String.Empty
     Public Property ArgumentCaption As String = "التصنيف"
     Public Property ValueCaption As String = "القيمة"
     Public Property ArgumentFormatString As String = "{A}"
     Public Property ValueFormatString As String = "{V:N2}"
-    Public Property Availability As SilaWorkspaceMetricAvailability = SilaWorkspaceMetricAvailability.Available
+    Public Property Availability As VelratoWorkspaceMetricAvailability = VelratoWorkspaceMetricAvailability.Available
 
     ''' <summary>
     ''' Checks run in order: availability, missing source, fully empty table, then required columns.
@@ -21,7 +21,7 @@ Public NotInheritable Class SilaWorkspaceChartBindingDefinition
     Public Function Validate(source As System.Data.DataTable, ByRef errorMessage As String) As Boolean
         errorMessage = String.Empty
 
-        If Availability <> SilaWorkspaceMetricAvailability.Available Then
+        If Availability <> VelratoWorkspaceMetricAvailability.Available Then
             errorMessage = "بيانات هذا الرسم غير متاحة."
             Return False
         End If

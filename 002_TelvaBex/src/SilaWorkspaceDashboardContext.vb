@@ -1,5 +1,5 @@
 Public NotInheritable Class SilaWorkspaceDashboardContext
-    Public Property Mode As SilaWorkspaceDashboardMode = SilaWorkspaceDashboardMode.Sales
+    Public Property Mode As VelratoWorkspaceDashboardMode = VelratoWorkspaceDashboardMode.Sales
     Public Property DocumentType As Integer
     Public Property FromDate As Date
     Public Property ToDate As Date
@@ -14,7 +14,7 @@ Public NotInheritable Class SilaWorkspaceDashboardContext
     Public Property PageSize As Integer = 100
     Public Property CanViewAmounts As Boolean = True
     Public Property CanViewInvoiceMargin As Boolean
-    Public Property InvoiceAnalysisDimension As SilaWorkspaceInvoiceAnalysisDimension = SilaWorkspaceInvoiceAnalysisDimension.Daily
+    Public Property InvoiceAnalysisDimension As VelratoWorkspaceInvoiceAnalysisDimension = VelratoWorkspaceInvoiceAnalysisDimension.Daily
 
     Public Property DataScope As SilaWorkspaceDataScope
     Public Property SheetID As Integer

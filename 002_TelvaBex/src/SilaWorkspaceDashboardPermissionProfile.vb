@@ -16,7 +16,7 @@ Public NotInheritable Class SilaWorkspaceDashboardPermissionProfile
     ''' A null module or null key yields an empty key, which matches no case and gives a profile
     ''' with no commands and no verified dashboard.
     ''' </summary>
-    Public Shared Function FromModule(moduleDefinition As SilaWorkspaceModuleDefinition) As SilaWorkspaceDashboardPermissionProfile
+    Public Shared Function FromModule(moduleDefinition As VelratoWorkspaceModuleDefinition) As SilaWorkspaceDashboardPermissionProfile
         Dim providerKey = If(moduleDefinition Is Nothing, String.Empty, If(moduleDefinition.DashboardProviderKey, String.Empty).Trim())
         Dim profile As New SilaWorkspaceDashboardPermissionProfile With {.ProviderKey = providerKey}
         ' The key is trimmed and compared in upper case, so "inventory " matches INVENTORY.

@@ -53,7 +53,7 @@ Public NotInheritable Class SilaWorkspaceDocumentCommandResolver
     End Sub
 
     Public Shared Function ResolveDocumentType(commandName As String,
-                                        Optional metadata As SilaWorkspaceDocumentCommandInfo = Nothing,
+                                        Optional metadata As VelratoWorkspaceDocumentCommandInfo = Nothing,
                                         Optional fallbackDocumentType As Integer = 0) As Integer
         ' A positive metadata type takes priority over the table. Zero or negative metadata falls
         ' through to the name lookup.

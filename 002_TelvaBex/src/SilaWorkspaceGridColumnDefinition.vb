@@ -5,14 +5,14 @@ Public NotInheritable Class SilaWorkspaceGridColumnDefinition
     Public Property DisplayOrder As Integer
     Public Property FormatString As String = String.Empty
     Public Property Unit As String = String.Empty
-    Public Property Availability As SilaWorkspaceMetricAvailability = SilaWorkspaceMetricAvailability.Available
+    Public Property Availability As VelratoWorkspaceMetricAvailability = VelratoWorkspaceMetricAvailability.Available
     Public Property Sensitive As Boolean
     Public Property IsTechnical As Boolean
     Public Property Visible As Boolean = True
     Public Property AllowSummary As Boolean
     Public Property SummaryKind As DevExpress.Data.SummaryItemType = DevExpress.Data.SummaryItemType.None
 
-    Public ReadOnly Property EffectiveAvailability As SilaWorkspaceMetricAvailability
+    Public ReadOnly Property EffectiveAvailability As VelratoWorkspaceMetricAvailability
         Get
             Return Availability
         End Get
@@ -25,7 +25,7 @@ Public NotInheritable Class SilaWorkspaceGridColumnDefinition
     ''' </summary>
     Public ReadOnly Property IsVisible As Boolean
         Get
-            Return Visible AndAlso Not IsTechnical AndAlso Not SilaWorkspaceUiPolicy.IsTechnicalFieldName(FieldName) AndAlso EffectiveAvailability = SilaWorkspaceMetricAvailability.Available
+            Return Visible AndAlso Not IsTechnical AndAlso Not SilaWorkspaceUiPolicy.IsTechnicalFieldName(FieldName) AndAlso EffectiveAvailability = VelratoWorkspaceMetricAvailability.Available
         End Get
     End Property
 
@@ -34,7 +34,7 @@ Public NotInheritable Class SilaWorkspaceGridColumnDefinition
     ''' technical list, whatever isTechnical says. AllowSummary and SummaryKind keep their defaults,
     ''' False and None.
     ''' </summary>
-    Public Shared Function Define(fieldName As String, caption As String, sourceExpression As String, displayOrder As Integer, Optional visible As Boolean = True, Optional sensitive As Boolean = False, Optional availability As SilaWorkspaceMetricAvailability = SilaWorkspaceMetricAvailability.Available, Optional formatString As String = "", Optional unit As String = "", Optional isTechnical As Boolean = False) As SilaWorkspaceGridColumnDefinition
+    Public Shared Function Define(fieldName As String, caption As String, sourceExpression As String, displayOrder As Integer, Optional visible As Boolean = True, Optional sensitive As Boolean = False, Optional availability As VelratoWorkspaceMetricAvailability = VelratoWorkspaceMetricAvailability.Available, Optional formatString As String = "", Optional unit As String = "", Optional isTechnical As Boolean = False) As SilaWorkspaceGridColumnDefinition
         Return New SilaWorkspaceGridColumnDefinition() With {
             .FieldName = If(fieldName, String.Empty),
             .Caption = If(caption, String.Empty),

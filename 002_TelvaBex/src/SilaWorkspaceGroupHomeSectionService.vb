@@ -83,7 +83,7 @@ Public NotInheritable Class SilaWorkspaceGroupHomeSectionService
         result(sectionKey.ToLowerInvariant()) = Convert.ToInt32(reader("Collapsed")) <> 0
     End Sub
 
-    Public Shared Async Function LoadForSessionAsync(ByVal session As SilaWorkspaceShortcutSessionKey) As Task(Of Dictionary(Of String, Boolean))
+    Public Shared Async Function LoadForSessionAsync(ByVal session As VelratoWorkspaceShortcutSessionKey) As Task(Of Dictionary(Of String, Boolean))
         Dim result As Dictionary(Of String, Boolean) = Nothing
         If session Is Nothing OrElse Not session.IsCurrent() Then Throw New InvalidOperationException("Home section session changed.")
         Using connection = New SqlConnection(session.ConnectionStringValue)
@@ -106,7 +106,7 @@ Public NotInheritable Class SilaWorkspaceGroupHomeSectionService
         Return result
     End Function
 
-    Public Shared Async Function SaveForSessionAsync(ByVal session As SilaWorkspaceShortcutSessionKey, ByVal sectionKey As String, ByVal collapsed As Boolean) As Task(Of Boolean)
+    Public Shared Async Function SaveForSessionAsync(ByVal session As VelratoWorkspaceShortcutSessionKey, ByVal sectionKey As String, ByVal collapsed As Boolean) As Task(Of Boolean)
         If session Is Nothing OrElse Not session.IsCurrent() Then Throw New InvalidOperationException("Home section session changed.")
         If Not IsKnownSection(sectionKey) Then Return False
         Using connection = New SqlConnection(session.ConnectionStringValue)

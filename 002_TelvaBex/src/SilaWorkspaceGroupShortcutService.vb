@@ -74,7 +74,7 @@ Public NotInheritable Class SilaWorkspaceGroupShortcutService
             .DocumentType = Convert.ToInt32(reader("DocumentType"))}
     End Function
 
-    Public Shared Async Function LoadForSessionAsync(session As SilaWorkspaceShortcutSessionKey) _
+    Public Shared Async Function LoadForSessionAsync(session As VelratoWorkspaceShortcutSessionKey) _
         As Task(Of List(Of SilaWorkspaceShortcutDefinition))
         If session Is Nothing OrElse Not session.IsCurrent() Then
             Throw New InvalidOperationException("Shortcut session changed.")

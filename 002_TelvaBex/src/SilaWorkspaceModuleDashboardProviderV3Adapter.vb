@@ -43,13 +43,13 @@ Public NotInheritable Class SilaWorkspaceModuleDashboardProviderV3Adapter
         End Get
     End Property
 
-    Public Async Function LoadMovementPageAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage) Implements ISilaWorkspaceDashboardProviderV3.LoadMovementPageAsync
+    Public Async Function LoadMovementPageAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage) Implements ISilaWorkspaceDashboardProviderV3.LoadMovementPageAsync
         ' Each call loads the whole summary again; movement pages and alerts share no load.
         Dim snapshot = Await LoadSummaryAsync(context, cancellationToken)
         ' The copy keeps callers from changing the snapshot's own rows.
         Dim rows = If(snapshot Is Nothing OrElse snapshot.DetailRows Is Nothing, New DataTable(), snapshot.DetailRows.Copy())
 
-        Return New SilaWorkspaceMovementPage With {
+        Return New VelratoWorkspaceMovementPage With {
             .Rows = rows,
             .TotalRows = rows.Rows.Count,
             .PageIndex = 1,
@@ -57,13 +57,13 @@ Public NotInheritable Class SilaWorkspaceModuleDashboardProviderV3Adapter
         }
     End Function
 
-    Public Async Function LoadSummaryAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot) Implements ISilaWorkspaceDashboardProviderV3.LoadSummaryAsync
+    Public Async Function LoadSummaryAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot) Implements ISilaWorkspaceDashboardProviderV3.LoadSummaryAsync
         ' The inner result may still be null, which both callers check.
         If _inner Is Nothing Then Return New SilaWorkspaceModuleDashboardSnapshot()
         Return Await _inner.LoadAsync(context, cancellationToken)
     End Function
 
-    Public Async Function LoadAlertsAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of DataTable) Implements ISilaWorkspaceDashboardProviderV3.LoadAlertsAsync
+    Public Async Function LoadAlertsAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of DataTable) Implements ISilaWorkspaceDashboardProviderV3.LoadAlertsAsync
         Dim snapshot = Await LoadSummaryAsync(context, cancellationToken)
         Return If(snapshot Is Nothing OrElse snapshot.Alerts Is Nothing, New DataTable(), snapshot.Alerts.Copy())
     End Function

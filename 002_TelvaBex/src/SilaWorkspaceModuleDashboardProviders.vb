@@ -8,7 +8,7 @@ Imports System.Data
 ''' them.
 ''' </summary>
 Public NotInheritable Class SilaPayrollWorkspaceDashboardProvider
-    Inherits SilaWorkspaceModuleDashboardProviderBase
+    Inherits VelratoWorkspaceModuleDashboardProviderBase
     Implements ISilaWorkspacePagedModuleDashboardProvider
 
     Public Overrides ReadOnly Property ProviderKey As String
@@ -17,13 +17,13 @@ Public NotInheritable Class SilaPayrollWorkspaceDashboardProvider
         End Get
     End Property
 
-    Private Shared Function PayrollChartValueCaption(ByVal context As SilaWorkspaceModuleDashboardContext) As String
+    Private Shared Function PayrollChartValueCaption(ByVal context As VelratoWorkspaceModuleDashboardContext) As String
         ' A missing context is treated as allowed to see amounts, the same rule as every other
         ' amount check in this class.
         Return If(context Is Nothing OrElse context.CanViewAmounts, "صافي المرتبات", "عدد الموظفين")
     End Function
 
-    Public Overrides Async Function LoadAsync(ByVal context As SilaWorkspaceModuleDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
+    Public Overrides Async Function LoadAsync(ByVal context As VelratoWorkspaceModuleDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
         Dim snapshot As New SilaWorkspaceModuleDashboardSnapshot With {.AccentColor = Drawing.Color.FromArgb(126, 84, 153), .ChartTitle = "اتجاه كشوف المرتبات"}
         snapshot.ChartBinding = New SilaWorkspaceChartBindingDefinition With {
             .ArgumentMember = "Argument",
@@ -34,7 +34,7 @@ Public NotInheritable Class SilaPayrollWorkspaceDashboardProvider
             .ValueFormatString = If(context Is Nothing OrElse context.CanViewAmounts, "{V:N2}", "{V:N0}")
         }
         snapshot.DetailTitle = "أحدث كشوف المرتبات"
-        snapshot.ChartKind = SilaWorkspaceModuleChartKind.Line
+        snapshot.ChartKind = VelratoWorkspaceModuleChartKind.Line
         snapshot.EmptyMessage = "لا توجد كشوف مرتبات ضمن الفترة المحددة."
         ' The first argument of each column matches a column alias in the page query.
         SetDetailColumns(snapshot, {
@@ -65,7 +65,7 @@ Public NotInheritable Class SilaPayrollWorkspaceDashboardProvider
             Return snapshot
         End If
 
-        Dim dateFilter = SilaWorkspaceModuleDashboardProviderBase.DateFilter("r.PeriodEnd", context)
+        Dim dateFilter = VelratoWorkspaceModuleDashboardProviderBase.DateFilter("r.PeriodEnd", context)
         Dim search = SearchFilter(context, New String() {"r.RunNo", "r.PayrollGroup", "r.RunStatus", "r.RunNote"})
         ' When amounts are hidden this is empty, so the SELECT goes straight from employee count
         ' to problem count. The string must therefore end with its own comma.
@@ -106,23 +106,23 @@ Public NotInheritable Class SilaPayrollWorkspaceDashboardProvider
         snapshot.DetailRows = New DataTable()
 
         Dim canViewAmounts = context Is Nothing OrElse context.CanViewAmounts
-        AddMetric(snapshot, "الموظفون في آخر كشف", Number(latestRows, "EmployeeCount"), SilaWorkspaceMetricKind.Count, "EmployeeCount", False, SilaWorkspaceMetricAvailability.Available, "", "", "LatestRecord", "TblPayrollRun.EmployeeCount for latest run", "PayrollRun", "")
-        AddMetric(snapshot, "الأساسي", Number(latestRows, "TotalBaseSalary"), SilaWorkspaceMetricKind.Amount, "BaseSalary", True, If(canViewAmounts, SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.PermissionDenied), "", "", "LatestRecord", "TblPayrollRun.TotalBaseSalary for latest run", "PayrollRun", "")
-        AddMetric(snapshot, "الإضافات", Number(latestRows, "TotalIncrease"), SilaWorkspaceMetricKind.Amount, "Increase", True, If(canViewAmounts, SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.PermissionDenied), "", "", "LatestRecord", "TblPayrollRun.TotalManualIncrease for latest run", "PayrollRun", "")
-        AddMetric(snapshot, "الاستقطاعات", Number(latestRows, "TotalDeduction"), SilaWorkspaceMetricKind.Amount, "Deduction", True, If(canViewAmounts, SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.PermissionDenied), "", "", "LatestRecord", "TblPayrollRun.TotalManualDeduction for latest run", "PayrollRun", "")
-        AddMetric(snapshot, "الصافي", Number(latestRows, "TotalNet"), SilaWorkspaceMetricKind.Amount, "Net", True, If(canViewAmounts, SilaWorkspaceMetricAvailability.Available, SilaWorkspaceMetricAvailability.PermissionDenied), "", "", "LatestRecord", "TblPayrollRun.TotalFinalNet for latest run", "PayrollRun", "")
+        AddMetric(snapshot, "الموظفون في آخر كشف", Number(latestRows, "EmployeeCount"), VelratoWorkspaceMetricKind.Count, "EmployeeCount", False, VelratoWorkspaceMetricAvailability.Available, "", "", "LatestRecord", "TblPayrollRun.EmployeeCount for latest run", "PayrollRun", "")
+        AddMetric(snapshot, "الأساسي", Number(latestRows, "TotalBaseSalary"), VelratoWorkspaceMetricKind.Amount, "BaseSalary", True, If(canViewAmounts, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.PermissionDenied), "", "", "LatestRecord", "TblPayrollRun.TotalBaseSalary for latest run", "PayrollRun", "")
+        AddMetric(snapshot, "الإضافات", Number(latestRows, "TotalIncrease"), VelratoWorkspaceMetricKind.Amount, "Increase", True, If(canViewAmounts, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.PermissionDenied), "", "", "LatestRecord", "TblPayrollRun.TotalManualIncrease for latest run", "PayrollRun", "")
+        AddMetric(snapshot, "الاستقطاعات", Number(latestRows, "TotalDeduction"), VelratoWorkspaceMetricKind.Amount, "Deduction", True, If(canViewAmounts, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.PermissionDenied), "", "", "LatestRecord", "TblPayrollRun.TotalManualDeduction for latest run", "PayrollRun", "")
+        AddMetric(snapshot, "الصافي", Number(latestRows, "TotalNet"), VelratoWorkspaceMetricKind.Amount, "Net", True, If(canViewAmounts, VelratoWorkspaceMetricAvailability.Available, VelratoWorkspaceMetricAvailability.PermissionDenied), "", "", "LatestRecord", "TblPayrollRun.TotalFinalNet for latest run", "PayrollRun", "")
         ' The drilldown pair PayrollState/Problems must match the filter in LoadMovementPageAsync.
-        AddMetric(snapshot, "المشكلات", Number(latestRows, "ProblemCount"), SilaWorkspaceMetricKind.Count, "Problems", False, SilaWorkspaceMetricAvailability.Available, "PayrollState", "Problems", "LatestRecord", "TblPayrollRun.ProblemCount for latest run", "PayrollRun", "")
+        AddMetric(snapshot, "المشكلات", Number(latestRows, "ProblemCount"), VelratoWorkspaceMetricKind.Count, "Problems", False, VelratoWorkspaceMetricAvailability.Available, "PayrollState", "Problems", "LatestRecord", "TblPayrollRun.ProblemCount for latest run", "PayrollRun", "")
         ' The alert is raised only when the latest run in range has at least one problem.
         If Number(latestRows, "ProblemCount") > 0 Then AddAlert(snapshot, "مشكلات في آخر كشف", Number(latestRows, "ProblemCount").ToString("N0", System.Globalization.CultureInfo.CurrentCulture) & " مشكلة تحتاج مراجعة قبل الاعتماد.", "المرتبات")
 
         Return snapshot
     End Function
 
-    Public Async Function LoadMovementPageAsync(ByVal context As SilaWorkspaceModuleDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage) Implements ISilaWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
+    Public Async Function LoadMovementPageAsync(ByVal context As VelratoWorkspaceModuleDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage) Implements ISilaWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
         ' Returns an empty page for the same missing-table case as LoadAsync.
-        If Not SilaRuntimeSchemaInspector.HasDatabaseColumn("TblPayrollRun", "PayrollRunID") Then Return New SilaWorkspaceMovementPage()
-        Dim dateFilter = SilaWorkspaceModuleDashboardProviderBase.DateFilter("r.PeriodEnd", context)
+        If Not SilaRuntimeSchemaInspector.HasDatabaseColumn("TblPayrollRun", "PayrollRunID") Then Return New VelratoWorkspaceMovementPage()
+        Dim dateFilter = VelratoWorkspaceModuleDashboardProviderBase.DateFilter("r.PeriodEnd", context)
         Dim search = SearchFilter(context, New String() {"r.RunNo", "r.PayrollGroup", "r.RunStatus", "r.RunNote"})
         Dim drilldownFilter As String = String.Empty
         ' The Problems drilldown keeps only runs with a positive problem count. DocumentDate
@@ -156,11 +156,11 @@ End Class
 ''' disables every capability.
 ''' </summary>
 Public NotInheritable Class SilaWorkspaceActivityDashboardProvider
-    Inherits SilaWorkspaceModuleDashboardProviderBase
+    Inherits VelratoWorkspaceModuleDashboardProviderBase
 
-    Private ReadOnly _moduleDefinition As SilaWorkspaceModuleDefinition
+    Private ReadOnly _moduleDefinition As VelratoWorkspaceModuleDefinition
 
-    Public Sub New(ByVal moduleDefinition As SilaWorkspaceModuleDefinition)
+    Public Sub New(ByVal moduleDefinition As VelratoWorkspaceModuleDefinition)
         _moduleDefinition = moduleDefinition
     End Sub
 
@@ -172,7 +172,7 @@ Public NotInheritable Class SilaWorkspaceActivityDashboardProvider
         End Get
     End Property
 
-    Public Overrides Function LoadAsync(ByVal context As SilaWorkspaceModuleDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
+    Public Overrides Function LoadAsync(ByVal context As VelratoWorkspaceModuleDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
         ' Cancellation is still honoured even though no data is loaded.
         cancellationToken.ThrowIfCancellationRequested()
         Return Task.FromResult(New SilaWorkspaceModuleDashboardSnapshot With {

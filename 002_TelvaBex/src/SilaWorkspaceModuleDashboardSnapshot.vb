@@ -21,7 +21,7 @@ Public NotInheritable Class SilaWorkspaceModuleDashboardSnapshot
     ''' Every list and table starts empty rather than Nothing, so the dashboard can bind them
     ''' without null checks.
     ''' </summary>
-    Public Property Metrics As New List(Of SilaWorkspaceMetric)()
+    Public Property Metrics As New List(Of VelratoWorkspaceMetric)()
     Public Property MetricsErrorMessage As String = String.Empty
     Public Property ChartRows As DataTable = New DataTable()
     Public Property ChartErrorMessage As String = String.Empty
@@ -48,7 +48,7 @@ Public NotInheritable Class SilaWorkspaceModuleDashboardSnapshot
         .ArgumentMember = "Argument",
         .ValueMember = "MetricValue"
     }
-    Public Property ChartKind As SilaWorkspaceModuleChartKind = SilaWorkspaceModuleChartKind.Bar
+    Public Property ChartKind As VelratoWorkspaceModuleChartKind = VelratoWorkspaceModuleChartKind.Bar
     Public Property AccentColor As Color = Color.FromArgb(18, 142, 116)
     Public Property EmptyMessage As String = String.Empty
     ''' <summary>

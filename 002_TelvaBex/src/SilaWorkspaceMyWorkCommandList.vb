@@ -8,7 +8,7 @@ Imports DevExpress.XtraBars
 Public NotInheritable Class SilaWorkspaceMyWorkCommandList
     Public Const DesignIconSize As Integer = 18
 
-    Private ReadOnly _commands As New List(Of SilaWorkspaceCommandDefinition)()
+    Private ReadOnly _commands As New List(Of VelratoWorkspaceCommandDefinition)()
 
     Public ReadOnly Property Count As Integer
         Get
@@ -16,7 +16,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkCommandList
         End Get
     End Property
 
-    Public Function Build(ByVal moduleDefinition As SilaWorkspaceModuleDefinition, ByVal deviceDpi As Integer) As DataTable
+    Public Function Build(ByVal moduleDefinition As VelratoWorkspaceModuleDefinition, ByVal deviceDpi As Integer) As DataTable
         ' Cleared first so keys from an earlier build cannot resolve to stale commands.
         _commands.Clear()
 
@@ -33,7 +33,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkCommandList
         ' The icon is never smaller than the design size, even below 96 dpi.
         Dim iconEdge As Integer = Math.Max(DesignIconSize, CInt(DesignIconSize * dpiScale))
         Dim iconSize As New Size(iconEdge, iconEdge)
-        Dim added As New HashSet(Of SilaWorkspaceCommandDefinition)()
+        Dim added As New HashSet(Of VelratoWorkspaceCommandDefinition)()
 
         For Each groupDefinition In moduleDefinition.Groups.
             Where(Function(candidate) candidate IsNot Nothing AndAlso candidate.Commands IsNot Nothing).
@@ -69,7 +69,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkCommandList
     ''' <summary>
     ''' Returns Nothing for a null, non-numeric or out-of-range key.
     ''' </summary>
-    Public Function Find(ByVal commandKey As String) As SilaWorkspaceCommandDefinition
+    Public Function Find(ByVal commandKey As String) As VelratoWorkspaceCommandDefinition
         Dim rowIndex As Integer
         If Not Integer.TryParse(If(commandKey, String.Empty).Trim(),
             Globalization.NumberStyles.Integer,
@@ -85,15 +85,15 @@ Public NotInheritable Class SilaWorkspaceMyWorkCommandList
     ''' <summary>
     ''' Check items are left out, along with null, disallowed and disabled commands.
     ''' </summary>
-    Private Shared Function IsListed(ByVal command As SilaWorkspaceCommandDefinition) As Boolean
+    Private Shared Function IsListed(ByVal command As VelratoWorkspaceCommandDefinition) As Boolean
         Return command IsNot Nothing AndAlso
                command.Allowed AndAlso
                command.Enabled AndAlso
                Not TypeOf command.SourceItem Is BarCheckItem
     End Function
 
-    Private Shared Function ResolveIcon(ByVal command As SilaWorkspaceCommandDefinition,
-                                        ByVal moduleDefinition As SilaWorkspaceModuleDefinition,
+    Private Shared Function ResolveIcon(ByVal command As VelratoWorkspaceCommandDefinition,
+                                        ByVal moduleDefinition As VelratoWorkspaceModuleDefinition,
                                         ByVal iconSize As Size) As Object
         Dim svgImage As SvgImage = If(command.SvgImage, moduleDefinition.SvgImage)
         Dim rasterImage As Image = If(command.RasterImage, moduleDefinition.RasterImage)

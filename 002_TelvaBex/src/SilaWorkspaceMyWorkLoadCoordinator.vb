@@ -51,8 +51,8 @@ Public NotInheritable Class SilaWorkspaceMyWorkLoadCoordinator
     End Sub
 
     Public Async Function LoadAsync(ByVal lifetimeToken As CancellationToken,
-                                    ByVal read As Func(Of CancellationToken, Task(Of SilaWorkspaceMyWorkResult)),
-                                    Optional ByVal kpiHint As Func(Of SilaWorkspaceMyWorkResult, String) = Nothing) As Task
+                                    ByVal read As Func(Of CancellationToken, Task(Of VelratoWorkspaceMyWorkResult)),
+                                    Optional ByVal kpiHint As Func(Of VelratoWorkspaceMyWorkResult, String) = Nothing) As Task
         If read Is Nothing OrElse _view.IsDisposed OrElse _view.Disposing OrElse lifetimeToken.IsCancellationRequested Then Return
 
         CancelPending()

@@ -18,7 +18,7 @@ Public NotInheritable Class SilaWorkspaceDynamicRibbonManager
     ''' </summary>
     Private ReadOnly _ownerThreadId As Integer = Threading.Thread.CurrentThread.ManagedThreadId
     Private _disposed As Boolean
-    Private _committedDocumentProjection As SilaWorkspaceDocumentRibbonProjectionSnapshot
+    Private _committedDocumentProjection As VelratoWorkspaceDocumentRibbonProjectionSnapshot
     Private _committedModuleKey As String
     Private _snapshot As New SilaWorkspaceDynamicRibbonSnapshot With {.State = SilaWorkspaceDynamicRibbonLoadState.NotStarted}
 
@@ -42,7 +42,7 @@ Public NotInheritable Class SilaWorkspaceDynamicRibbonManager
         ' Each call makes all earlier versions stale, so a slower earlier load cannot overwrite a
         ' newer one.
         Dim version = Threading.Interlocked.Increment(_requestVersion)
-        _loadSessionKey = SilaSessionContext.Current.CacheKey
+        _loadSessionKey = VelratoSessionContext.Current.CacheKey
         _loadScopeIdentity = documentScopeIdentity
         ' Session and permission identity are recorded here so that IsCurrent can reject the load
         ' if either changes before it finishes.
@@ -83,11 +83,11 @@ Public NotInheritable Class SilaWorkspaceDynamicRibbonManager
     ''' </summary>
     Public Function IsCurrent(version As Integer) As Boolean
         Return Not _disposed AndAlso version = Threading.Volatile.Read(_requestVersion) AndAlso
-            String.Equals(_loadSessionKey, SilaSessionContext.Current.CacheKey, StringComparison.Ordinal) AndAlso
+            String.Equals(_loadSessionKey, VelratoSessionContext.Current.CacheKey, StringComparison.Ordinal) AndAlso
             String.Equals(_loadPermissionIdentity, SilaWorkspaceAuthorizationService.CurrentPermissionIdentity(), StringComparison.Ordinal)
     End Function
 
-    Public Function CommitProjection(version As Integer, projection As SilaWorkspaceDocumentRibbonProjectionSnapshot, commitAction As Action) As Boolean
+    Public Function CommitProjection(version As Integer, projection As VelratoWorkspaceDocumentRibbonProjectionSnapshot, commitAction As Action) As Boolean
         If Not IsCurrent(version) OrElse projection Is Nothing OrElse Not projection.IsComplete OrElse projection.RequestVersion <> version OrElse commitAction Is Nothing OrElse
             Threading.Thread.CurrentThread.ManagedThreadId <> _ownerThreadId OrElse
             Not String.Equals(projection.ScopeIdentity, _loadScopeIdentity, StringComparison.Ordinal) OrElse String.IsNullOrWhiteSpace(projection.ModuleKey) OrElse
@@ -122,7 +122,7 @@ Public NotInheritable Class SilaWorkspaceDynamicRibbonManager
         End Try
     End Function
 
-    Public ReadOnly Property CommittedDocumentProjection As SilaWorkspaceDocumentRibbonProjectionSnapshot
+    Public ReadOnly Property CommittedDocumentProjection As VelratoWorkspaceDocumentRibbonProjectionSnapshot
         Get
             Return _committedDocumentProjection
         End Get
@@ -381,7 +381,7 @@ Public NotInheritable Class SilaWorkspaceRibbonVisibilityPolicy
     Private Shared Function IsEffectiveVisibleItem(item As BarItem) As Boolean
         If item Is Nothing Then Return False
         Try
-            Dim commandDefinition As SilaWorkspaceCommandDefinition = TryCast(item.Tag, SilaWorkspaceCommandDefinition)
+            Dim commandDefinition As VelratoWorkspaceCommandDefinition = TryCast(item.Tag, VelratoWorkspaceCommandDefinition)
             ' An item whose definition is not allowed counts as hidden whatever its Visibility.
             ' Items with any other Tag depend only on Visibility.
             If commandDefinition IsNot Nothing AndAlso Not commandDefinition.Allowed Then Return False

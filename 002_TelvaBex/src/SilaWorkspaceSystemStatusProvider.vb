@@ -7,14 +7,14 @@ Imports System.Threading
 ''' alert categories.
 ''' </summary>
 Public NotInheritable Class SilaWorkspaceSystemStatusProvider
-    Inherits SilaWorkspaceModuleDashboardProviderBase
+    Inherits VelratoWorkspaceModuleDashboardProviderBase
 
     ''' <summary>
     ''' This is used only to check whether the user is allowed the history command.
     ''' </summary>
-    Private ReadOnly _moduleDefinition As SilaWorkspaceModuleDefinition
+    Private ReadOnly _moduleDefinition As VelratoWorkspaceModuleDefinition
 
-    Public Sub New(moduleDefinition As SilaWorkspaceModuleDefinition)
+    Public Sub New(moduleDefinition As VelratoWorkspaceModuleDefinition)
         _moduleDefinition = moduleDefinition
     End Sub
 
@@ -42,8 +42,8 @@ Public NotInheritable Class SilaWorkspaceSystemStatusProvider
 
         ' Text metrics carry a numeric value of zero. The displayed text travels in the last
         ' argument.
-        AddMetric(snapshot, caption, 0D, SilaWorkspaceMetricKind.Count, key, False,
-                  SilaWorkspaceMetricAvailability.Available, String.Empty, String.Empty,
+        AddMetric(snapshot, caption, 0D, VelratoWorkspaceMetricKind.Count, key, False,
+                  VelratoWorkspaceMetricAvailability.Available, String.Empty, String.Empty,
                   "CurrentPeriod", "Current runtime session state", "Current company and user", normalizedValue)
     End Sub
 
@@ -244,7 +244,7 @@ Public NotInheritable Class SilaWorkspaceSystemStatusProvider
     ''' Only allowed commands count. Null groups, commands and source items are skipped, and the
     ''' name match ignores case.
     ''' </summary>
-    Private Shared Function ModuleContainsCommand(moduleDefinition As SilaWorkspaceModuleDefinition, commandName As String) As Boolean
+    Private Shared Function ModuleContainsCommand(moduleDefinition As VelratoWorkspaceModuleDefinition, commandName As String) As Boolean
         Return moduleDefinition IsNot Nothing AndAlso
                moduleDefinition.Groups IsNot Nothing AndAlso
                moduleDefinition.Groups.Where(Function(group) group IsNot Nothing AndAlso group.Commands IsNot Nothing) _
@@ -370,7 +370,7 @@ Public NotInheritable Class SilaWorkspaceSystemStatusProvider
         Return userName & " - " & groupName
     End Function
 
-    Public Overrides Async Function LoadAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As System.Threading.CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
+    Public Overrides Async Function LoadAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As System.Threading.CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
         cancellationToken.ThrowIfCancellationRequested()
 
         ' Without the history command, no activity queries run and the chart shows alert
@@ -392,7 +392,7 @@ Public NotInheritable Class SilaWorkspaceSystemStatusProvider
             .ChartTitle = If(canViewUserHistory, "نشاط المستخدم خلال آخر 7 أيام", "التنبيهات حسب النوع"),
             .AlertsTitle = "تنبيهات النظام والنشاط الأخير",
             .DetailTitle = "الميزات المفعّلة في الاشتراك",
-            .ChartKind = SilaWorkspaceModuleChartKind.Bar,
+            .ChartKind = VelratoWorkspaceModuleChartKind.Bar,
             .AccentColor = SilaWorkspaceThemeHelper.PrimaryColor,
             .EmptyMessage = "لا توجد تفاصيل إضافية متاحة لهذه الجلسة.",
             .Capabilities = New SilaWorkspaceDashboardCapabilities() With {

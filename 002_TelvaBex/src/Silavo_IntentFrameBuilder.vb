@@ -44,7 +44,7 @@ Public Class SilaIntentFrame
     Public Property RequestedFields As New List(Of String)
 
     <JsonProperty("date_range")>
-    Public Property DateRange As SilaPlanDateRange = Nothing
+    Public Property DateRange As VelratoPlanDateRange = Nothing
 
     <JsonProperty("output_preference")>
     Public Property OutputPreference As String = "auto"

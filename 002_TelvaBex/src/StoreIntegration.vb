@@ -44,14 +44,14 @@ Public NotInheritable Class VelratoStoreHttp
 
     ''' <summary>ينفّذ طلب POST واحداً لنقطة نهاية المتجر؛ لا وصول دائري ولا إعادة محاولة هنا.</summary>
     Public Shared Async Function Post(endpoint As Uri, key As Guid, secret As String, body As Byte(),
-                                      token As CancellationToken, Optional transport As HttpMessageHandler = Nothing) As Task(Of VelratoStoreHttpResult)
+                                      token As CancellationToken, Optional transport As HttpMessageHandler = Nothing) As Task(Of SilaStoreHttpResult)
         If Not tlsReady Then
             ' OR adds TLS 1.2 and keeps the protocols already enabled. This setting applies to the
             ' whole process.
             ServicePointManager.SecurityProtocol = ServicePointManager.SecurityProtocol Or SecurityProtocolType.Tls12
             tlsReady = True
         End If
-        Dim result As New VelratoStoreHttpResult()
+        Dim result As New SilaStoreHttpResult()
         Dim stamp As Long = DateTimeOffset.UtcNow.ToUnixTimeSeconds()
         Dim timestamp As String = stamp.ToString(CultureInfo.InvariantCulture)
         Dim nonce As String = VelratoStoreProtocol.Nonce()
@@ -137,7 +137,7 @@ Public NotInheritable Class VelratoStoreConnectionTest
     End Function
 
     ''' <summary>رسالة عربية طبية عملية حسب نوع فشل النقل أو الرد.</summary>
-    Public Shared Function Describe(result As VelratoStoreHttpResult) As String
+    Public Shared Function Describe(result As SilaStoreHttpResult) As String
         If result Is Nothing Then Return ""
         Select Case result.Status
             ' The probe counts as a success when the store answers 400 or 422, the same as 200 or
@@ -193,7 +193,7 @@ Public NotInheritable Class VelratoStoreConnectionTest
     ''' <summary>يصف رمز فشل الاستعلام (لوحة العمليات) بالنص ذاته المستخدم في اختبار الاتصال.</summary>
     Public Shared Function DescribeCode(code As String) As String
         If String.IsNullOrWhiteSpace(code) Then Return ""
-        Dim result As New VelratoStoreHttpResult()
+        Dim result As New SilaStoreHttpResult()
         ' Exactly three digits are required, so "HTTP_503" gives 503 but "HTTP_50" goes to the
         ' connect branch.
         Dim httpMatch = Regex.Match(code, "^HTTP_(\d{3})$")
@@ -212,7 +212,7 @@ Public NotInheritable Class VelratoStoreConnectionTest
 
     Public Class Outcome
         Public Property Success As Boolean
-        Public Property Result As VelratoStoreHttpResult
+        Public Property Result As SilaStoreHttpResult
         Public Property Message As String = ""
         Public Property ClockSkewSeconds As Double?
     End Class

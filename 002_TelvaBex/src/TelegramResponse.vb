@@ -17,7 +17,7 @@ Public Class TelegramResponse
     ''' <summary>
     ''' Each instance gets its own list, so attachments can be added without creating it first.
     ''' </summary>
-    Public Property Documents As New List(Of VelratoTelegramDocumentAttachment)
+    Public Property Documents As New List(Of SilaTelegramDocumentAttachment)
     Public Property RequestId As String = Nothing
     Public Property InputTokens As Long = 0
     Public Property OutputTokens As Long = 0

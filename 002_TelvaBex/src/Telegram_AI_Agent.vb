@@ -7,7 +7,7 @@ Imports Telegram.Bot.Types.ReplyMarkups
 Public Class VelratoSuggestionBuildResult
     Public Property MessageText As String = ""
     Public Property ReplyMarkup As Object = Nothing
-    Public Property PendingSession As VelratoPendingPlanSession = Nothing
+    Public Property PendingSession As SilaPendingPlanSession = Nothing
 End Class
 
 Public NotInheritable Class VelratoTelegramInlinePicker
@@ -16,7 +16,7 @@ Public NotInheritable Class VelratoTelegramInlinePicker
     Private Sub New()
     End Sub
 
-    Public Shared Function BuildPicker(sessionId As String, entityType As String, options As IEnumerable(Of VelratoSuggestionOption), Optional logContext As VelratoAiLogContext = Nothing) As InlineKeyboardMarkup
+    Public Shared Function BuildPicker(sessionId As String, entityType As String, options As IEnumerable(Of VelratoSuggestionOption), Optional logContext As SilaAiLogContext = Nothing) As InlineKeyboardMarkup
         If options Is Nothing Then Return Nothing
 
         Dim rows As New List(Of InlineKeyboardButton())
@@ -47,7 +47,7 @@ Public NotInheritable Class VelratoTelegramInlinePicker
         Return New InlineKeyboardMarkup(CType(rows, IEnumerable(Of IEnumerable(Of InlineKeyboardButton))))
     End Function
 
-    Public Shared Function BuildCallbackButton(label As String, callbackData As String, Optional logContext As VelratoAiLogContext = Nothing) As InlineKeyboardButton
+    Public Shared Function BuildCallbackButton(label As String, callbackData As String, Optional logContext As SilaAiLogContext = Nothing) As InlineKeyboardButton
         If Not ValidateCallbackData(callbackData, logContext, BuildSafePurposeForLog(label, Nothing)) Then
             Throw New ArgumentException("Telegram inline callback_data is too long or empty.")
         End If
@@ -61,7 +61,7 @@ Public NotInheritable Class VelratoTelegramInlinePicker
         Return InlineKeyboardButton.WithCallbackData(buttonLabel, callbackData)
     End Function
 
-    Public Shared Function ValidateCallbackData(callbackData As String, Optional logContext As VelratoAiLogContext = Nothing, Optional purpose As String = "") As Boolean
+    Public Shared Function ValidateCallbackData(callbackData As String, Optional logContext As SilaAiLogContext = Nothing, Optional purpose As String = "") As Boolean
         Dim data = If(callbackData, "")
         Dim byteCount = Encoding.UTF8.GetByteCount(data)
         BuildSafePurposeForLog(purpose, logContext)
@@ -69,7 +69,7 @@ Public NotInheritable Class VelratoTelegramInlinePicker
         Return True
     End Function
 
-    Private Shared Function BuildSafePurposeForLog(value As String, Optional logContext As VelratoAiLogContext = Nothing) As String
+    Private Shared Function BuildSafePurposeForLog(value As String, Optional logContext As SilaAiLogContext = Nothing) As String
         Dim purpose = If(value, "").Trim()
         Try
             purpose = VelratoResultFormatter.NormalizeOutgoingText(purpose, logContext).Trim()
@@ -85,7 +85,7 @@ Public NotInheritable Class VelratoTelegramInlinePicker
         Return purpose
     End Function
 
-    Private Shared Function BuildDisplayLabel(optionItem As VelratoSuggestionOption, entityType As String, logContext As VelratoAiLogContext) As String
+    Private Shared Function BuildDisplayLabel(optionItem As VelratoSuggestionOption, entityType As String, logContext As SilaAiLogContext) As String
         If optionItem Is Nothing Then Return ""
 
         If IsAccountDisplayEntityType(entityType) AndAlso optionItem.EntityId > 0 Then
@@ -123,7 +123,7 @@ Public NotInheritable Class VelratoTelegramInlinePicker
         End Select
     End Function
 
-    Private Shared Function TryBuildAccountParentDisplayLabel(optionItem As VelratoSuggestionOption, logContext As VelratoAiLogContext) As String
+    Private Shared Function TryBuildAccountParentDisplayLabel(optionItem As VelratoSuggestionOption, logContext As SilaAiLogContext) As String
         Try
             Dim softDeletePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblTree", "t", "Del")
             Dim table = VelratoSqlExecutor.ExecuteLookup(
@@ -219,7 +219,7 @@ Public NotInheritable Class VelratoTelegramResponseBuilder
     Private Sub New()
     End Sub
 
-    Public Shared Function Build(result As VelratoProcessResult) As TelegramResponse
+    Public Shared Function Build(result As SilaProcessResult) As TelegramResponse
         Dim response As New TelegramResponse() With {
             .ParseMode = Nothing,
             .ReplyMarkup = Nothing,
@@ -228,7 +228,7 @@ Public NotInheritable Class VelratoTelegramResponseBuilder
             .DocumentFileName = Nothing,
             .DocumentMimeType = Nothing,
             .DocumentPath = Nothing,
-            .Documents = New List(Of VelratoTelegramDocumentAttachment)()
+            .Documents = New List(Of SilaTelegramDocumentAttachment)()
         }
 
         If result Is Nothing Then
@@ -260,7 +260,7 @@ Public NotInheritable Class VelratoTelegramResponseBuilder
         If result.Documents IsNot Nothing AndAlso result.Documents.Count > 0 Then
             For Each document In result.Documents
                 If document IsNot Nothing Then
-                    response.Documents.Add(New VelratoTelegramDocumentAttachment() With {
+                    response.Documents.Add(New SilaTelegramDocumentAttachment() With {
                         .DocumentPath = If(document.DocumentPath, ""),
                         .DocumentCaption = VelratoResultFormatter.CleanTelegramReportCaption(If(document.DocumentCaption, result.MessageText)),
                         .DocumentFileName = If(document.DocumentFileName, ""),

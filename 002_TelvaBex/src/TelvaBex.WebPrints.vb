@@ -105,7 +105,7 @@ Partial Public NotInheritable Class SilaWebPrints
     Private Shared Function ReadCapturedCatalog(connection As SqlConnection, transaction As SqlTransaction,
                                                 source As String, user As PrintUser, key As String,
                                                 result As ReportResult) As DataTable
-        Dim context = SilaReportStudioContext.CaptureWeb(source, user.SessionID)
+        Dim context = VelratoReportStudioContext.CaptureWeb(source, user.SessionID)
         If Not context.CaptureValid OrElse context.Actor <> user.Web.UserNo Then _
             Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
         SilaReportStudioService.DemandCurrentAuthority(context)
@@ -258,7 +258,7 @@ Partial Public NotInheritable Class SilaWebPrints
     ''' must have a handoff entry and a matching source column, or the method throws. Null
     ''' source values stay null. An unknown key is rejected as not available.
     ''' </summary>
-    Private Shared Function ReadCapturedFinancialCatalog(context As SilaReportStudioContext,
+    Private Shared Function ReadCapturedFinancialCatalog(context As VelratoReportStudioContext,
                                                          key As String,
                                                          result As ReportResult) As DataTable
         Dim source = LoadNativeFinancialCore(context, key, CompatNativeParameters(result.Shown), True)

@@ -500,7 +500,7 @@ Public Module TelvaBexAlertCenterService
         Next
     End Sub
 
-    Private Function LoadSnoozedReminderIds(items As List(Of SilaReminderItem), userNo As Long) As HashSet(Of Long)
+    Private Function LoadSnoozedReminderIds(items As List(Of VelratoReminderItem), userNo As Long) As HashSet(Of Long)
         Dim result As New HashSet(Of Long)()
         If items Is Nothing OrElse items.Count = 0 Then Return result
         Try
@@ -540,11 +540,11 @@ Public Module TelvaBexAlertCenterService
 
     Private Sub AddPersonalReminderAlerts(alerts As DataTable, dueLimit As Date)
         Dim userNo As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
-        Dim items As List(Of SilaReminderItem) = SilaReminderService.LoadPendingForCenter(TelvaBexModule.OBJ.SQLconn.ConnectionString, userNo, dueLimit)
+        Dim items As List(Of VelratoReminderItem) = SilaReminderService.LoadPendingForCenter(TelvaBexModule.OBJ.SQLconn.ConnectionString, userNo, dueLimit)
         ' A failed snooze lookup returns an empty set, so items then show only their own New or
         ' Overdue status.
         Dim snoozedIds As HashSet(Of Long) = LoadSnoozedReminderIds(items, userNo)
-        For Each item As SilaReminderItem In items
+        For Each item As VelratoReminderItem In items
             ImportPersonalReminderAlert(alerts, item)
             ' Snoozed is written after the import, which sets New or Overdue. Reversing the order
             ' would lose the snooze mark.
@@ -559,7 +559,7 @@ Public Module TelvaBexAlertCenterService
     ''' before import. AddAlert copies only the standard columns, so the personal values are stamped
     ''' again on the imported row below.
     ''' </summary>
-    Friend Sub ImportPersonalReminderAlert(alerts As DataTable, item As SilaReminderItem)
+    Friend Sub ImportPersonalReminderAlert(alerts As DataTable, item As VelratoReminderItem)
         Dim row As DataRow = alerts.NewRow()
         For Each column As DataColumn In alerts.Columns
             If column.DataType Is GetType(String) Then row(column) = ""

@@ -96,7 +96,7 @@ Public NotInheritable Class SilaInvoicePrintAccountBalance
     End Function
 
     Private Shared Function CurrentSessionKey() As String
-        Dim context = SilaSessionContext.Current
+        Dim context = VelratoSessionContext.Current
         ' With no session context the key is String.Empty, so two reads without a context compare
         ' equal.
         Return If(context Is Nothing, String.Empty, context.CacheKey)

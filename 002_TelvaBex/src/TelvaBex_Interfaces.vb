@@ -50,7 +50,7 @@ Public Interface ISilaWorkspaceModuleLifecycle
 End Interface
 
 Public Interface ISilaWorkspaceModuleRoot
-	Property ModuleDefinition() As SilaWorkspaceModuleDefinition
+	Property ModuleDefinition() As VelratoWorkspaceModuleDefinition
 End Interface
 
 ''' <summary>
@@ -62,7 +62,7 @@ End Interface
 
 
 Public Interface ISilaWorkspacePagedModuleDashboardProvider
-	Function LoadMovementPageAsync(context As SilaWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage)
+	Function LoadMovementPageAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
 End Interface
 
 ''' <summary>
@@ -88,9 +88,9 @@ Public Interface ISilaWorkspaceDashboardView
 
 	ReadOnly Property ViewKind() As SilaWorkspaceDashboardViewKind
 	Sub InitializeDashboard(ByVal title As String, ByVal accentColor As Color, ByVal canViewAmounts As Boolean)
-	Function CreateContext(ByVal moduleDefinition As SilaWorkspaceModuleDefinition) As SilaWorkspaceModuleDashboardContext
+	Function CreateContext(ByVal moduleDefinition As VelratoWorkspaceModuleDefinition) As VelratoWorkspaceModuleDashboardContext
 	Sub BindSnapshot(ByVal snapshot As SilaWorkspaceModuleDashboardSnapshot)
-	Sub BindMovementPage(ByVal page As SilaWorkspaceMovementPage)
+	Sub BindMovementPage(ByVal page As VelratoWorkspaceMovementPage)
 	''' <summary>
 	''' message defaults to Nothing, so a state can be set without any text.
 	''' </summary>
@@ -105,11 +105,11 @@ End Interface
 ''' and SaveOrderAsync receives the order as the enumeration order of orderedTargetKeys.
 ''' </summary>
 Public Interface ISilaWorkspaceShortcutService
-	Function EnsureReadyAsync() As Task(Of SilaWorkspaceShortcutOperationResult)
+	Function EnsureReadyAsync() As Task(Of VelratoWorkspaceShortcutOperationResult)
 	Function LoadAsync(ByVal userNo As Long) As Task(Of List(Of SilaWorkspaceShortcutDefinition))
-	Function SaveAsync(ByVal userNo As Long, ByVal route As SilaWorkspaceRouteDescriptor) As Task(Of SilaWorkspaceShortcutOperationResult)
-	Function RemoveAsync(ByVal userNo As Long, ByVal targetKey As String) As Task(Of SilaWorkspaceShortcutOperationResult)
-	Function SaveOrderAsync(ByVal userNo As Long, ByVal orderedTargetKeys As IEnumerable(Of String)) As Task(Of SilaWorkspaceShortcutOperationResult)
+	Function SaveAsync(ByVal userNo As Long, ByVal route As SilaWorkspaceRouteDescriptor) As Task(Of VelratoWorkspaceShortcutOperationResult)
+	Function RemoveAsync(ByVal userNo As Long, ByVal targetKey As String) As Task(Of VelratoWorkspaceShortcutOperationResult)
+	Function SaveOrderAsync(ByVal userNo As Long, ByVal orderedTargetKeys As IEnumerable(Of String)) As Task(Of VelratoWorkspaceShortcutOperationResult)
 End Interface
 ''' <summary>
 ''' Takes SilaWorkspaceDashboardContext, while the module providers below take
@@ -117,20 +117,20 @@ End Interface
 ''' </summary>
 Public Interface ISilaWorkspaceDashboardProvider
 	Function LoadSheetsAsync(ByVal cancellationToken As CancellationToken) As Task(Of DataTable)
-	Function LoadAnalyticsAsync(ByVal context As SilaWorkspaceDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of SilaWorkspaceDashboardSnapshot)
-	Function LoadMovementPageAsync(ByVal context As SilaWorkspaceDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage)
+	Function LoadAnalyticsAsync(ByVal context As SilaWorkspaceDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceDashboardSnapshot)
+	Function LoadMovementPageAsync(ByVal context As SilaWorkspaceDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
 	ReadOnly Property CanViewAmounts() As Boolean
 End Interface
 Public Interface ISilaWorkspaceModuleDashboardProvider
 	ReadOnly Property ProviderKey() As String
-	Function LoadAsync(ByVal context As SilaWorkspaceModuleDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
+	Function LoadAsync(ByVal context As VelratoWorkspaceModuleDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
 	ReadOnly Property CanViewAmounts() As Boolean
 End Interface
 Public Interface ISilaWorkspaceDashboardProviderV3
 	ReadOnly Property ProviderKey() As String
-	Function LoadSummaryAsync(ByVal context As SilaWorkspaceModuleDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
-	Function LoadAlertsAsync(ByVal context As SilaWorkspaceModuleDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of DataTable)
-	Function LoadMovementPageAsync(ByVal context As SilaWorkspaceModuleDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of SilaWorkspaceMovementPage)
+	Function LoadSummaryAsync(ByVal context As VelratoWorkspaceModuleDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
+	Function LoadAlertsAsync(ByVal context As VelratoWorkspaceModuleDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of DataTable)
+	Function LoadMovementPageAsync(ByVal context As VelratoWorkspaceModuleDashboardContext, ByVal cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage)
 	ReadOnly Property CanViewAmounts() As Boolean
 	ReadOnly Property Capabilities() As SilaWorkspaceDashboardCapabilities
 End Interface
@@ -212,7 +212,7 @@ Public Interface ISilaWhatsAppRoutingCredentialProvider
 	Function AcceptsCredential(ByVal key As String) As Boolean
 End Interface
 Public Interface ISilaWhatsAppProvider
-	Function CreateSessionAsync(ByVal request As SilaWhatsAppSessionCreateRequest, ByVal cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionDetails)
+	Function CreateSessionAsync(ByVal request As VelratoWhatsAppSessionCreateRequest, ByVal cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionDetails)
 	Function ConnectSessionAsync(ByVal sessionId As String, ByVal cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionConnectResult)
 	Function GetQrCodeAsync(ByVal sessionId As String, ByVal cancellationToken As CancellationToken) As Task(Of SilaWhatsAppQrCodeResult)
 	''' <summary>
@@ -228,20 +228,20 @@ Public Interface ISilaWhatsAppProvider
 	Function SendDocumentAsync(ByVal sessionApiKey As String, ByVal request As SilaWhatsAppSendRequest, ByVal cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSendResult)
 End Interface
 Public Interface ISilaWhatsAppSessionAdministrationProvider
-	Function UpdateSessionAsync(ByVal sessionId As String, ByVal request As SilaWhatsAppSessionUpdateRequest, ByVal cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionDetails)
+	Function UpdateSessionAsync(ByVal sessionId As String, ByVal request As SilaWhatsAppSessionUpdateRequest, ByVal cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionDetails)
 	Function RestartSessionAsync(ByVal sessionId As String, ByVal cancellationToken As CancellationToken) As Task
 	Function GetSessionUserInfoAsync(ByVal sessionApiKey As String, ByVal cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionUserInfo)
 	Function GetSessionLogsAsync(ByVal sessionId As String, ByVal page As Integer, ByVal perPage As Integer, ByVal cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionLogPage)
 	Function RegenerateSessionApiKeyAsync(ByVal sessionId As String, ByVal cancellationToken As CancellationToken) As Task(Of String)
 End Interface
 Public Interface ISilaWhatsAppRemoteSessionDiscoveryProvider
-	Function ListRemoteSessionsAsync(ByVal cancellationToken As CancellationToken) As Task(Of IList(Of SilaWhatsAppRemoteSessionSummary))
+	Function ListRemoteSessionsAsync(ByVal cancellationToken As CancellationToken) As Task(Of IList(Of VelratoWhatsAppRemoteSessionSummary))
 End Interface
 ''' <summary>
 ''' Friend interfaces from here on are visible only inside this assembly.
 ''' </summary>
 Friend Interface ISilaWhatsAppSessionAdoptionProvider
-	Function ResolveExistingSessionAsync(ByVal reference As SilaWhatsAppSessionReference, ByVal cancellationToken As CancellationToken) As Task(Of SilaWhatsAppRemoteSessionSummary)
+	Function ResolveExistingSessionAsync(ByVal reference As VelratoWhatsAppSessionReference, ByVal cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppRemoteSessionSummary)
 End Interface
 Friend Interface ISilaWhatsAppSessionCredentialSink
 	Sub Replace(ByVal sessionId As String, ByVal key As String)

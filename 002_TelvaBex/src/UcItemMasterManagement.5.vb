@@ -22,7 +22,7 @@ Partial Public Class UcItemMasterManagement
             Return
         End If
 
-        Dim store As SilaStoreLookup = New SilaStoreLookup With {
+        Dim store As VelratoStoreLookup = New VelratoStoreLookup With {
             .StoreID = ReadLong(TxtStoreID.Text),
             .StoreName = TxtStoreName.Text,
             .StoreTreeID = ReadLong(TxtStoreTreeID.Text),
@@ -103,13 +103,13 @@ Partial Public Class UcItemMasterManagement
     ''' The save runs inside this Try, so exceptions from the service call and from the reload are
     ''' all shown by ShowException. A missing result is treated as a failure.
     ''' </summary>
-    Private Sub ExecuteSave(action As Func(Of SilaItemMasterSaveResult), section As UcItemMasterSection)
+    Private Sub ExecuteSave(action As Func(Of VelratoItemMasterSaveResult), section As UcItemMasterSection)
         Try
             ' isNew is taken from the ID field before the service call and the reload, so it
             ' reflects what the user was editing rather than the record loaded afterwards. An ID
             ' of 0 or less, including an empty field, counts as a new record.
             Dim isNew As Boolean = (CurrentEntityID(section) <= 0)
-            Dim result As SilaItemMasterSaveResult = action.Invoke()
+            Dim result As VelratoItemMasterSaveResult = action.Invoke()
             If result Is Nothing OrElse Not result.IsSuccess Then
                 ShowServiceError(If(result Is Nothing, "تعذر إكمال الحفظ؛ لم تُرجع الخدمة نتيجة.", result.Message))
                 Return
@@ -175,7 +175,7 @@ Partial Public Class UcItemMasterManagement
         End If
 
         Dim focusedNode As TreeListNode = TreeListCategories.FocusedNode
-        Dim category As SilaItemCategoryLookup = If(focusedNode Is Nothing, Nothing, TryCast(TreeListCategories.GetDataRecordByNode(focusedNode), SilaItemCategoryLookup))
+        Dim category As VelratoItemCategoryLookup = If(focusedNode Is Nothing, Nothing, TryCast(TreeListCategories.GetDataRecordByNode(focusedNode), VelratoItemCategoryLookup))
         If category Is Nothing Then
             DevExpress.XtraEditors.XtraMessageBox.Show(
                 "اختر الفئة المطلوب حذفها من الشجرة أولاً.",
@@ -193,7 +193,7 @@ Partial Public Class UcItemMasterManagement
         End If
 
         Try
-            Dim result As SilaItemMasterSaveResult = SilaItemMasterDataService.DeleteCategory(
+            Dim result As VelratoItemMasterSaveResult = SilaItemMasterDataService.DeleteCategory(
                 category.CategoryID, ConnectionString, SaveUser)
             If Not result.IsSuccess Then
                 ShowServiceError(result.Message)
@@ -221,7 +221,7 @@ Partial Public Class UcItemMasterManagement
             Return
         End If
 
-        Dim store As SilaStoreLookup = TryCast(GridViewStores.GetFocusedRow(), SilaStoreLookup)
+        Dim store As VelratoStoreLookup = TryCast(GridViewStores.GetFocusedRow(), VelratoStoreLookup)
         If store Is Nothing Then
             DevExpress.XtraEditors.XtraMessageBox.Show(
                 "اختر المخزن المطلوب حذفه من القائمة أولاً.",
@@ -239,7 +239,7 @@ Partial Public Class UcItemMasterManagement
         End If
 
         Try
-            Dim result As SilaItemMasterSaveResult = SilaItemMasterDataService.DeleteStore(store.StoreID, ConnectionString)
+            Dim result As VelratoItemMasterSaveResult = SilaItemMasterDataService.DeleteStore(store.StoreID, ConnectionString)
             If Not result.IsSuccess Then
                 ShowServiceError(result.Message)
                 Return
@@ -270,7 +270,7 @@ Partial Public Class UcItemMasterManagement
     End Sub
 
     Private Sub ExecuteStop(section As UcItemMasterSection, entityID As Long, entityName As String,
-                            action As Func(Of Long, SilaItemMasterSaveResult))
+                            action As Func(Of Long, VelratoItemMasterSaveResult))
         If Not RequireConnection() Then
             Return
         End If
@@ -294,7 +294,7 @@ Partial Public Class UcItemMasterManagement
         End If
 
         Try
-            Dim result As SilaItemMasterSaveResult = action.Invoke(entityID)
+            Dim result As VelratoItemMasterSaveResult = action.Invoke(entityID)
             If result Is Nothing OrElse Not result.IsSuccess Then
                 ShowServiceError(If(result Is Nothing, "تعذر إكمال الإيقاف.", result.Message))
                 Return
@@ -456,7 +456,7 @@ Partial Public Class UcItemMasterManagement
     ''' fills "i" with 0, "no" with the ID, "name" with the display path and Col5 with the code, and
     ''' leaves Col6 and Col7 blank.
     ''' </summary>
-    Private Shared Function BuildCategorySearchTable(values As IEnumerable(Of SilaItemCategoryLookup)) As DataTable
+    Private Shared Function BuildCategorySearchTable(values As IEnumerable(Of VelratoItemCategoryLookup)) As DataTable
         Dim table As DataTable = CreateSearchTable()
         For Each item In values
             table.Rows.Add(0, item.CategoryID, item.DisplayPath, item.CategoryCode, "", "")
@@ -488,7 +488,7 @@ Partial Public Class UcItemMasterManagement
             Return ""
         End If
 
-        Dim item As SilaItemCategoryLookup = _categories.FirstOrDefault(Function(category) category.CategoryID = categoryID.Value)
+        Dim item As VelratoItemCategoryLookup = _categories.FirstOrDefault(Function(category) category.CategoryID = categoryID.Value)
         If item Is Nothing Then
             Return ""
         End If

@@ -49,7 +49,7 @@ Public Class UcItemShortcutPanel
     Private _sheetID As Long
     Private _showPrice As Boolean = True
     Private _canManage As Boolean = True
-    Private _loadedSet As SilaItemShortcutSet
+    Private _loadedSet As VelratoItemShortcutSet
     Private _currentPageID As Long
     Private _reloading As Boolean
     Private _tablesReady As Boolean
@@ -117,7 +117,7 @@ Public Class UcItemShortcutPanel
         If Not hadPage Then _currentPageID = _loadedSet.Pages(0).IDNumber
 
         For Each page As SilaItemShortcutPage In _loadedSet.Pages
-            For Each button As SilaItemShortcutButton In page.Buttons
+            For Each button As VelratoItemShortcutButton In page.Buttons
                 Dim fullName = button.DisplayText
                 Dim nameSize = If(fullName.Length > LongNameThreshold, "11px", "12px")
                 Dim fontPx = If(nameSize = "11px", 11, 12)
@@ -152,7 +152,7 @@ Public Class UcItemShortcutPanel
         If _loadedSet Is Nothing OrElse _itemsTable.Columns.Count = 0 Then Return
         Dim prices As New Dictionary(Of Long, String)()
         For Each page As SilaItemShortcutPage In _loadedSet.Pages
-            For Each button As SilaItemShortcutButton In page.Buttons
+            For Each button As VelratoItemShortcutButton In page.Buttons
                 ' If one item appears on several pages, the last page's price wins. Rows with no
                 ' matching button get an empty price.
                 prices(button.ItemID) = PriceText(button)
@@ -165,7 +165,7 @@ Public Class UcItemShortcutPanel
         Next
     End Sub
 
-    Private Function PriceText(button As SilaItemShortcutButton) As String
+    Private Function PriceText(button As VelratoItemShortcutButton) As String
         If Not _showPrice OrElse Not button.ItemSar.HasValue Then Return ""
         ' Three decimals in the current culture, for example 1234.5 gives "1,234.500" under en-US.
         Return button.ItemSar.Value.ToString("n3", CultureInfo.CurrentCulture)
@@ -730,7 +730,7 @@ Public Class UcItemShortcutPanel
         ' Calls made while a load is in flight return at once and are not queued.
         If _reloading Then Return
         _reloading = True
-        Dim loaded As SilaItemShortcutSet
+        Dim loaded As VelratoItemShortcutSet
         Try
             loaded = Await SilaItemShortcutService.LoadSetAsync(_sheetID)
             ' The control may have been closed while the load awaited.

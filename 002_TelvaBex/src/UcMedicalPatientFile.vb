@@ -286,7 +286,7 @@ Public Class UcMedicalPatientFile
             Dim activeDocumentType = MedicalPatientFileService.ResolveAttachmentPreview(connectionString, patientNumber, archiveId, documentId, visitId)
             If recordedDocumentType <> activeDocumentType Then Throw New InvalidOperationException("نوع مستند المرفق المعروض لا يطابق النوع الموثق بعد إعادة التحقق؛ رُفضت المعاينة.")
             Dim store = VelratoArchiveCenterRuntime.CreateStore()
-            Dim fileReference As New VelratoArchiveFileRef With {.Storage = VelratoArchiveStorageKind.Document, .FileID = archiveId, .DocumentID = visitId, .DocumentType = activeDocumentType}
+            Dim fileReference As New VelratoArchiveFileRef With {.Storage = SilaArchiveStorageKind.Document, .FileID = archiveId, .DocumentID = visitId, .DocumentType = activeDocumentType}
             Using preview As New FrmAttachmentPreview()
                 preview.AttachFile(store, fileReference, If(row.Table.Columns.Contains("Title"), Convert.ToString(row("Title"), CultureInfo.InvariantCulture), ""))
                 VelratoFormPlacement.CenterOnOwner(preview, FindForm(), True)

@@ -467,7 +467,7 @@ Public Class UcReportFieldGuide
             End If
             Dim reportInfo As SilaReportInfo =
                 SilaReportFieldCatalog.FindReport(_reportId)
-            Dim frame As New SilaReportFrameInfo()
+            Dim frame As New VelratoReportFrameInfo()
             frame.Title = "دليل حقول الطباعة"
             ' A Nothing caption becomes an empty string instead of failing.
             frame.PrintedBy = Convert.ToString(TelvaBexModule.UserCaption)

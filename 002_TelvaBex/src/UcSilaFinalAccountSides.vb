@@ -145,7 +145,7 @@ Friend Class UcSilaFinalAccountSides
                            ByVal result As SilaFinalAccountsResult,
                            ByVal side As SilaFinalAccountsSide,
                            ByVal caption As String)
-        Dim lines As IReadOnlyList(Of SilaFinalAccountsLine) = SilaFinalAccountsTreeProjection.Build(result, Statement, side)
+        Dim lines As IReadOnlyList(Of VelratoFinalAccountsLine) = SilaFinalAccountsTreeProjection.Build(result, Statement, side)
         ' Ids are offset per section so debit and credit never collide. The header takes baseId,
         ' and lines with ParentNodeId 0 land under it. This holds only while line NodeIds run from
         ' 1 to the line count. For example, 5 debit lines use ids 1 to 6, so the credit section
@@ -155,7 +155,7 @@ Friend Class UcSilaFinalAccountSides
         ' lines totals 0.
         Dim total As Decimal = lines.Where(Function(line) line.ParentNodeId = 0).Sum(Function(line) line.TotalAmount)
         rows.Add(New StatementRow(baseId, 0, side, caption, total))
-        For Each line As SilaFinalAccountsLine In lines
+        For Each line As VelratoFinalAccountsLine In lines
             rows.Add(New StatementRow(baseId + line.NodeId, baseId + line.ParentNodeId, side, line.Caption, line.TotalAmount, line))
         Next
     End Sub
@@ -164,8 +164,8 @@ Friend Class UcSilaFinalAccountSides
     ''' Returns one side's lines in screen order. It skips the section header and descends only into
     ''' expanded nodes.
     ''' </summary>
-    Friend Function DisplayedRows(ByVal side As SilaFinalAccountsSide) As IReadOnlyList(Of SilaFinalAccountsLine)
-        Dim rows As New List(Of SilaFinalAccountsLine)
+    Friend Function DisplayedRows(ByVal side As SilaFinalAccountsSide) As IReadOnlyList(Of VelratoFinalAccountsLine)
+        Dim rows As New List(Of VelratoFinalAccountsLine)
         For Each node As TreeListNode In StatementTree.Nodes
             Dim row As StatementRow = ReadRow(node)
             If row IsNot Nothing AndAlso row.Side = side Then
@@ -176,7 +176,7 @@ Friend Class UcSilaFinalAccountSides
     End Function
 
     Private Sub AppendDisplayedRows(ByVal nodes As TreeListNodes,
-                                     ByVal rows As List(Of SilaFinalAccountsLine))
+                                     ByVal rows As List(Of VelratoFinalAccountsLine))
         For Each node As TreeListNode In nodes
             Dim row As StatementRow = ReadRow(node)
             If row IsNot Nothing AndAlso row.Line IsNot Nothing Then
@@ -534,7 +534,7 @@ Friend Class UcSilaFinalAccountSides
                        ByVal side As SilaFinalAccountsSide,
                        ByVal caption As String,
                        ByVal total As Decimal,
-                       Optional ByVal line As SilaFinalAccountsLine = Nothing)
+                       Optional ByVal line As VelratoFinalAccountsLine = Nothing)
             NodeId = id
             ParentNodeId = parentId
             Me.Side = side
@@ -547,7 +547,7 @@ Friend Class UcSilaFinalAccountSides
         Public ReadOnly Property ParentNodeId As Integer
         Public ReadOnly Property Side As SilaFinalAccountsSide
         Public ReadOnly Property Caption As String
-        Public ReadOnly Property Line As SilaFinalAccountsLine
+        Public ReadOnly Property Line As VelratoFinalAccountsLine
         Public Property HasDisplayedChildren As Boolean
 
         ''' <summary>
@@ -559,7 +559,7 @@ Friend Class UcSilaFinalAccountSides
                 If Line Is Nothing Then
                     Return _totalAmount
                 End If
-                Dim placement As SilaFinalAccountsPlacement = SilaFinalAccountsTreeProjection.Placement(Line, HasDisplayedChildren)
+                Dim placement As VelratoFinalAccountsPlacement = SilaFinalAccountsTreeProjection.Placement(Line, HasDisplayedChildren)
                 If placement.InPartial Then
                     Return Nothing
                 End If
@@ -572,7 +572,7 @@ Friend Class UcSilaFinalAccountSides
                 If Line Is Nothing Then
                     Return Nothing
                 End If
-                Dim placement As SilaFinalAccountsPlacement = SilaFinalAccountsTreeProjection.Placement(Line, HasDisplayedChildren)
+                Dim placement As VelratoFinalAccountsPlacement = SilaFinalAccountsTreeProjection.Placement(Line, HasDisplayedChildren)
                 If Not placement.InPartial Then
                     Return Nothing
                 End If

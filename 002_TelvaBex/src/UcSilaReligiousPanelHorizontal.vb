@@ -8,7 +8,7 @@ Partial Public Class UcSilaReligiousPanelHorizontal
 
     Private Const SingleLineContentFontSize As Single = 9.5F
     Private Const TwoLineContentFontSize As Single = 8.25F
-    Private _runtime As SilaReligiousRuntimeService
+    Private _runtime As VelratoReligiousRuntimeService
     Private _canManageCompanySettings As Boolean
     Private _quranItems As New List(Of SilaReligiousContentItem)
     Private _devotionalItems As New List(Of SilaReligiousContentItem)
@@ -140,7 +140,7 @@ Partial Public Class UcSilaReligiousPanelHorizontal
         End Set
     End Property
 
-    Public Sub AttachRuntime(runtime As SilaReligiousRuntimeService)
+    Public Sub AttachRuntime(runtime As VelratoReligiousRuntimeService)
         ' Attaching the same runtime again is a no-op, so the handler is never subscribed twice.
         ' Any previous runtime is unsubscribed first.
         If _runtime Is runtime Then Return

@@ -10,7 +10,7 @@ Public Class UcSilaWorkspaceFilterBar
     Public Event SearchChanged()
     Public Event DateRangeChanged()              ' Backward compatibility.
     Public Event PeriodRequested(ByVal periodKey As String) ' Backward compatibility.
-    Public Event DateRangeCommitted(ByVal selection As SilaWorkspaceDateRangeSelection)
+    Public Event DateRangeCommitted(ByVal selection As VelratoWorkspaceDateRangeSelection)
     Public Event SheetChanged()
     Public Event StoreChanged()
     Public Event CurrencyChanged()
@@ -29,7 +29,7 @@ Public Class UcSilaWorkspaceFilterBar
     ''' from an older one.
     ''' </summary>
     Private _dateRangeRequestVersion As Long
-    Private _lastCommittedSelection As SilaWorkspaceDateRangeSelection
+    Private _lastCommittedSelection As VelratoWorkspaceDateRangeSelection
 
     Public Sub New()
         ' This call is required by the designer.
@@ -113,19 +113,19 @@ Public Class UcSilaWorkspaceFilterBar
         End Get
     End Property
 
-    Public ReadOnly Property CurrentDateRangeSelection() As SilaWorkspaceDateRangeSelection
+    Public ReadOnly Property CurrentDateRangeSelection() As VelratoWorkspaceDateRangeSelection
         Get
             EnsureDateRange()
             ' Built from the current editor values and the last committed version. The version is
             ' not raised here, so this does not count as a commit.
-            Return New SilaWorkspaceDateRangeSelection(FromDate, ToDate, _activePeriodKey, _dateRangeRequestVersion)
+            Return New VelratoWorkspaceDateRangeSelection(FromDate, ToDate, _activePeriodKey, _dateRangeRequestVersion)
         End Get
     End Property
 
     ''' <summary>
     ''' Nothing until the first commit goes through.
     ''' </summary>
-    Public ReadOnly Property LastCommittedDateRangeSelection() As SilaWorkspaceDateRangeSelection
+    Public ReadOnly Property LastCommittedDateRangeSelection() As VelratoWorkspaceDateRangeSelection
         Get
             Return _lastCommittedSelection
         End Get
@@ -214,7 +214,7 @@ Public Class UcSilaWorkspaceFilterBar
         If normalizedToDate < normalizedFromDate Then
             normalizedToDate = normalizedFromDate
         End If
-        _lastCommittedSelection = New SilaWorkspaceDateRangeSelection(normalizedFromDate, normalizedToDate, _activePeriodKey, _dateRangeRequestVersion)
+        _lastCommittedSelection = New VelratoWorkspaceDateRangeSelection(normalizedFromDate, normalizedToDate, _activePeriodKey, _dateRangeRequestVersion)
         RaiseEvent DateRangeCommitted(_lastCommittedSelection)
     End Sub
 

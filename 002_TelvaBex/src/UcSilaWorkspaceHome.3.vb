@@ -112,7 +112,7 @@ Partial Public Class UcSilaWorkspaceHome
 
         ' There is no scroll coordinator at design time. Its users check for Nothing.
         If LicenseManager.UsageMode <> LicenseUsageMode.Designtime Then
-            _scrollCoordinator = New SilaWorkspaceHomeScrollCoordinator(Me, scrollApps)
+            _scrollCoordinator = New VelratoWorkspaceHomeScrollCoordinator(Me, scrollApps)
         End If
 
         AddHandler DevExpress.LookAndFeel.UserLookAndFeel.Default.StyleChanged, AddressOf WorkspaceThemeChanged
@@ -120,7 +120,7 @@ Partial Public Class UcSilaWorkspaceHome
 
     End Sub
 
-    Public Sub AttachReligiousRuntime(runtime As SilaReligiousRuntimeService, canManageCompanySettings As Boolean)
+    Public Sub AttachReligiousRuntime(runtime As VelratoReligiousRuntimeService, canManageCompanySettings As Boolean)
         _religiousRuntime = runtime
         religiousPanelWorkspaceHorizontal.CanManageCompanySettings = canManageCompanySettings
         ' The panel is requested only when a runtime exists and its settings enable the panel.
@@ -499,7 +499,7 @@ Partial Public Class UcSilaWorkspaceHome
         Dim nextKey As String = String.Empty
         If LicenseManager.UsageMode <> LicenseUsageMode.Designtime Then
             Try
-                Dim session As SilaSessionContext = SilaSessionContext.Current
+                Dim session As VelratoSessionContext = VelratoSessionContext.Current
                 nextKey = SilaWorkspaceHomeMyDayState.BuildKey(session.ServerName, session.DatabaseName, session.UserNumber)
             Catch ex As Exception
                 nextKey = String.Empty

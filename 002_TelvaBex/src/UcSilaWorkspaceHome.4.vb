@@ -206,7 +206,7 @@ Partial Public Class UcSilaWorkspaceHome
 
     Private Sub tileViewApps_CustomUnboundColumnData(ByVal sender As Object, ByVal e As CustomColumnDataEventArgs) Handles tileViewApps.CustomUnboundColumnData
         If Not e.IsGetData OrElse e.Column IsNot colTileImage Then Return
-        Dim modules = TryCast(gridApps.DataSource, IList(Of SilaWorkspaceModuleDefinition))
+        Dim modules = TryCast(gridApps.DataSource, IList(Of VelratoWorkspaceModuleDefinition))
         ' If the data source is not this list type or the row is out of range, the cell value is
         ' left unset.
         If modules Is Nothing OrElse e.ListSourceRowIndex < 0 OrElse e.ListSourceRowIndex >= modules.Count Then Return
@@ -278,10 +278,10 @@ Partial Public Class UcSilaWorkspaceHome
         End Set
     End Property
 
-    Public Sub BindModules(ByVal modules As IEnumerable(Of SilaWorkspaceModuleDefinition))
+    Public Sub BindModules(ByVal modules As IEnumerable(Of VelratoWorkspaceModuleDefinition))
         _shortcutBindingDirty = True
         _allModules.Clear()
-        _allModules.AddRange(If(modules, Enumerable.Empty(Of SilaWorkspaceModuleDefinition)()).
+        _allModules.AddRange(If(modules, Enumerable.Empty(Of VelratoWorkspaceModuleDefinition)()).
                              Where(Function(moduleDefinition)
                                        If moduleDefinition Is Nothing OrElse Not moduleDefinition.HasCommands Then Return False
                                        moduleDefinition.Caption = ResolveModuleCaption(moduleDefinition)
@@ -329,7 +329,7 @@ Partial Public Class UcSilaWorkspaceHome
         ApplySearchFilter()
     End Sub
 
-    Private Shared Function IsCompatibilitySecurityModule(ByVal moduleDefinition As SilaWorkspaceModuleDefinition) As Boolean
+    Private Shared Function IsCompatibilitySecurityModule(ByVal moduleDefinition As VelratoWorkspaceModuleDefinition) As Boolean
         Return moduleDefinition IsNot Nothing AndAlso String.Equals(moduleDefinition.Key, ModuleSecurity, StringComparison.OrdinalIgnoreCase)
     End Function
 
@@ -337,7 +337,7 @@ Partial Public Class UcSilaWorkspaceHome
     ''' Caption order: own caption, then the source page text, then the first group caption that is
     ''' not blank. All are trimmed.
     ''' </summary>
-    Private Shared Function ResolveModuleCaption(ByVal moduleDefinition As SilaWorkspaceModuleDefinition) As String
+    Private Shared Function ResolveModuleCaption(ByVal moduleDefinition As VelratoWorkspaceModuleDefinition) As String
         If moduleDefinition Is Nothing Then Return String.Empty
         If Not String.IsNullOrWhiteSpace(moduleDefinition.Caption) Then Return moduleDefinition.Caption.Trim()
         If moduleDefinition.SourcePage IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(moduleDefinition.SourcePage.Text) Then
@@ -351,7 +351,7 @@ Partial Public Class UcSilaWorkspaceHome
     ''' <summary>
     ''' Caption order: display caption, caption, source item caption, then the group caption.
     ''' </summary>
-    Private Shared Function ResolveCommandCaption(ByVal command As SilaWorkspaceCommandDefinition, ByVal group As SilaWorkspaceCommandGroupDefinition) As String
+    Private Shared Function ResolveCommandCaption(ByVal command As VelratoWorkspaceCommandDefinition, ByVal group As VelratoWorkspaceCommandGroupDefinition) As String
         If command Is Nothing Then Return String.Empty
         If Not String.IsNullOrWhiteSpace(command.DisplayCaption) Then Return command.DisplayCaption.Trim()
         If Not String.IsNullOrWhiteSpace(command.Caption) Then Return command.Caption.Trim()

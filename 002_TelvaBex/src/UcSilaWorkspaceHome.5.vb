@@ -35,7 +35,7 @@ Partial Public Class UcSilaWorkspaceHome
         _myDayLoadVersion += 1
 
         Dim myDayLoadVersion = _myDayLoadVersion
-        Dim sessionKey = SilaSessionContext.Current.CacheKey
+        Dim sessionKey = VelratoSessionContext.Current.CacheKey
         ' The previous token is cancelled and disposed before it is replaced, so only the newest
         ' load holds a live token.
         If _myDayCts IsNot Nothing Then
@@ -265,7 +265,7 @@ Partial Public Class UcSilaWorkspaceHome
 
         If e Is Nothing OrElse e.Item Is Nothing Then Return
 
-        Dim moduleDefinition As SilaWorkspaceModuleDefinition = TryCast(tileViewApps.GetRow(e.Item.RowHandle), SilaWorkspaceModuleDefinition)
+        Dim moduleDefinition As VelratoWorkspaceModuleDefinition = TryCast(tileViewApps.GetRow(e.Item.RowHandle), VelratoWorkspaceModuleDefinition)
         If moduleDefinition IsNot Nothing Then RaiseEvent ModuleDefinitionRequested(moduleDefinition)
 
     End Sub
@@ -324,7 +324,7 @@ Partial Public Class UcSilaWorkspaceHome
 
             ' Commands are searched across _allModules, while the module fallback below uses only
             ' _modules.
-            Dim command As SilaWorkspaceCommandDefinition =
+            Dim command As VelratoWorkspaceCommandDefinition =
                 _allModules.SelectMany(Function(moduleDefinition) moduleDefinition.Groups).
                 Where(Function(group) group IsNot Nothing AndAlso group.Commands IsNot Nothing).
                 SelectMany(Function(group) group.Commands).
@@ -334,7 +334,7 @@ Partial Public Class UcSilaWorkspaceHome
                 FirstOrDefault(Function(candidate) candidate.MatchesFilter(filterText))
             ' With no match at all the key is not consumed and passes on to the next handler.
             If command Is Nothing Then
-                Dim moduleDefinition As SilaWorkspaceModuleDefinition = _modules.OrderBy(Function(candidate) candidate.LauncherOrder).FirstOrDefault(Function(candidate) candidate.MatchesFilter(filterText))
+                Dim moduleDefinition As VelratoWorkspaceModuleDefinition = _modules.OrderBy(Function(candidate) candidate.LauncherOrder).FirstOrDefault(Function(candidate) candidate.MatchesFilter(filterText))
                 If moduleDefinition IsNot Nothing Then
                     e.Handled = True
                     e.SuppressKeyPress = True

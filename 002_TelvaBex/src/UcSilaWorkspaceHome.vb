@@ -105,8 +105,8 @@ Partial Public Class UcSilaWorkspaceHome
     ''' ReadOnly fixes the list references once construction ends. The lists' contents can still be
     ''' added to, removed from or reordered.
     ''' </summary>
-    Private ReadOnly _allModules As List(Of SilaWorkspaceModuleDefinition)
-    Private ReadOnly _modules As List(Of SilaWorkspaceModuleDefinition)
+    Private ReadOnly _allModules As List(Of VelratoWorkspaceModuleDefinition)
+    Private ReadOnly _modules As List(Of VelratoWorkspaceModuleDefinition)
     Private ReadOnly _personalShortcuts As List(Of SilaWorkspaceShortcutDefinition)
     Private Const AppsSurfaceMaximumWidth As Integer = 1180
     Private Const ShortcutSurfaceHeight As Integer = 162
@@ -131,11 +131,11 @@ Partial Public Class UcSilaWorkspaceHome
     Private _designerLayoutReady As Boolean
     Private _appsDesignerStyles As String
     Private _administrationDesignerStyles As String
-    Private _scrollCoordinator As SilaWorkspaceHomeScrollCoordinator
+    Private _scrollCoordinator As VelratoWorkspaceHomeScrollCoordinator
     Private _pendingScrollOffset As Integer
     Private _visualDensity As WorkspaceHomeVisualDensity
     Private _visualScale As Single
-    Private _religiousRuntime As SilaReligiousRuntimeService
+    Private _religiousRuntime As VelratoReligiousRuntimeService
     Private _religiousPanelRequestedVisible As Boolean
     Private _religiousPresentationMode As Integer
     Private _layingOutReligiousFooter As Boolean

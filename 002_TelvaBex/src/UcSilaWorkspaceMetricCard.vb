@@ -6,11 +6,11 @@ Imports System.Globalization
 Partial Public Class UcSilaWorkspaceMetricCard
     Inherits DevExpress.XtraEditors.XtraUserControl
 
-    Public Event MetricInvoked(metric As SilaWorkspaceMetric)
-    Public Event MetricDetailRequested(metric As SilaWorkspaceMetric)
+    Public Event MetricInvoked(metric As VelratoWorkspaceMetric)
+    Public Event MetricDetailRequested(metric As VelratoWorkspaceMetric)
 
     Private _metricKey As String = String.Empty
-    Private _metric As SilaWorkspaceMetric
+    Private _metric As VelratoWorkspaceMetric
     Public Property ProminentCaption As Boolean = False
 
     Public Sub New()
@@ -86,7 +86,7 @@ Partial Public Class UcSilaWorkspaceMetricCard
         End Set
     End Property
 
-    Public Sub BindMetric(metric As SilaWorkspaceMetric, canViewAmounts As Boolean)
+    Public Sub BindMetric(metric As VelratoWorkspaceMetric, canViewAmounts As Boolean)
         _metric = metric
 
         ' Hidden when the metric is missing, not visible, or sensitive and the user lacks amount
@@ -118,11 +118,11 @@ Partial Public Class UcSilaWorkspaceMetricCard
         End If
 
         Select Case metric.Kind
-            Case SilaWorkspaceMetricKind.Currency, SilaWorkspaceMetricKind.Ratio
+            Case VelratoWorkspaceMetricKind.Currency, VelratoWorkspaceMetricKind.Ratio
                 ' Formatting follows the current culture, e.g. 1234.5 shows as "1,234.50" under
                 ' en-US, and 12.34 as Percentage shows as "12.3%".
                 lblValue.Text = metric.Value.ToString("N2", CultureInfo.CurrentCulture)
-            Case SilaWorkspaceMetricKind.Percentage
+            Case VelratoWorkspaceMetricKind.Percentage
                 lblValue.Text = metric.Value.ToString("N1", CultureInfo.CurrentCulture) & "%"
             Case Else
                 lblValue.Text = metric.Value.ToString("N0", CultureInfo.CurrentCulture)
@@ -131,7 +131,7 @@ Partial Public Class UcSilaWorkspaceMetricCard
         Cursor = If(IsInteractive(metric) = False, Cursors.Default, Cursors.Hand)
     End Sub
 
-    Private Shared Function IsInteractive(metric As SilaWorkspaceMetric) As Boolean
+    Private Shared Function IsInteractive(metric As VelratoWorkspaceMetric) As Boolean
         Return metric IsNot Nothing AndAlso
                (Not String.IsNullOrWhiteSpace(metric.DrilldownKey) OrElse
                 Not String.IsNullOrWhiteSpace(metric.DetailCommandName))
@@ -164,14 +164,14 @@ Partial Public Class UcSilaWorkspaceMetricCard
         metricLayout.PerformLayout()
     End Sub
 
-    Private Shared Function ResolveComparisonText(metric As SilaWorkspaceMetric) As String
+    Private Shared Function ResolveComparisonText(metric As VelratoWorkspaceMetric) As String
         If metric Is Nothing OrElse metric.HasComparison = False Then Return String.Empty
 
         If Not String.IsNullOrWhiteSpace(metric.ComparisonDisplayValue) Then
             Return metric.ComparisonDisplayValue.Trim()
         End If
 
-        Dim previousText = If(metric.Kind = SilaWorkspaceMetricKind.Count,
+        Dim previousText = If(metric.Kind = VelratoWorkspaceMetricKind.Count,
                               metric.PreviousValue.ToString("N0", CultureInfo.CurrentCulture),
                               metric.PreviousValue.ToString("N2", CultureInfo.CurrentCulture))
 
@@ -185,7 +185,7 @@ Partial Public Class UcSilaWorkspaceMetricCard
         Return "السابق " & previousText & " | " & changeText
     End Function
 
-    Private Shared Function ResolveUnitText(metric As SilaWorkspaceMetric) As String
+    Private Shared Function ResolveUnitText(metric As VelratoWorkspaceMetric) As String
         If metric Is Nothing OrElse String.IsNullOrWhiteSpace(metric.Unit) Then Return String.Empty
 
         ' Unit codes are matched case-insensitively. Any other unit text is shown trimmed as

@@ -5,11 +5,11 @@ Imports DevExpress.XtraBars.Ribbon
 Public Class UcSilaWorkspaceRibbonSurface
     Inherits DevExpress.XtraEditors.XtraUserControl
 
-    Public Event CommandRequested(command As SilaWorkspaceCommandDefinition)
+    Public Event CommandRequested(command As VelratoWorkspaceCommandDefinition)
 
-    Private _moduleDefinition As SilaWorkspaceModuleDefinition
+    Private _moduleDefinition As VelratoWorkspaceModuleDefinition
     Private _filterText As String = String.Empty
-    Private ReadOnly _visibleCommands As New List(Of SilaWorkspaceCommandDefinition)()
+    Private ReadOnly _visibleCommands As New List(Of VelratoWorkspaceCommandDefinition)()
     Private ReadOnly _generatedItems As New List(Of BarItem)()
     Private ReadOnly _generatedGroups As New List(Of RibbonPageGroup)()
     Private ReadOnly _defaultPageImage As SvgImage
@@ -44,7 +44,7 @@ Public Class UcSilaWorkspaceRibbonSurface
         ribbonCommands.Refresh()
     End Sub
 
-    Public Sub BindModule(moduleDefinition As SilaWorkspaceModuleDefinition)
+    Public Sub BindModule(moduleDefinition As VelratoWorkspaceModuleDefinition)
         _moduleDefinition = moduleDefinition
 
         ' Both images are reset first so a raster image from the previous module does not linger.
@@ -97,7 +97,7 @@ Public Class UcSilaWorkspaceRibbonSurface
         End If
     End Sub
 
-    Public Function GetFirstEnabledCommand() As SilaWorkspaceCommandDefinition
+    Public Function GetFirstEnabledCommand() As VelratoWorkspaceCommandDefinition
         ' Order follows the built surface: groups first, then items within each group.
         Return _visibleCommands.FirstOrDefault(Function(command) command IsNot Nothing AndAlso command.Allowed AndAlso command.Enabled)
     End Function
@@ -165,7 +165,7 @@ Public Class UcSilaWorkspaceRibbonSurface
         SilaWorkspaceRibbonLayoutPolicy.Apply(ribbonCommands, Me, SilaWorkspaceRibbonPresentationMode.SingleSurface)
     End Sub
 
-    Private Function CreateRibbonItem(command As SilaWorkspaceCommandDefinition) As BarItem
+    Private Function CreateRibbonItem(command As VelratoWorkspaceCommandDefinition) As BarItem
         Dim checkCommand = TryCast(command.SourceItem, BarCheckItem)
         Dim item As BarItem
         If checkCommand IsNot Nothing Then
@@ -210,7 +210,7 @@ Public Class UcSilaWorkspaceRibbonSurface
         Return item
     End Function
 
-    Private Function FilterGroupCommands(commandGroup As SilaWorkspaceCommandGroupDefinition) As List(Of SilaWorkspaceCommandDefinition)
+    Private Function FilterGroupCommands(commandGroup As VelratoWorkspaceCommandGroupDefinition) As List(Of VelratoWorkspaceCommandDefinition)
         Dim commands = commandGroup.Commands.
             Where(Function(command) command IsNot Nothing AndAlso command.Allowed).
             OrderBy(Function(command) command.ItemOrder).
@@ -228,7 +228,7 @@ Public Class UcSilaWorkspaceRibbonSurface
     End Function
 
     Private Sub GeneratedItem_ItemClick(sender As Object, e As ItemClickEventArgs)
-        Dim command = TryCast(e.Item.Tag, SilaWorkspaceCommandDefinition)
+        Dim command = TryCast(e.Item.Tag, VelratoWorkspaceCommandDefinition)
         ' Checked again at click time, because Enabled on the item was copied only when it was
         ' built.
         If command Is Nothing OrElse Not command.Allowed OrElse Not command.Enabled Then Exit Sub

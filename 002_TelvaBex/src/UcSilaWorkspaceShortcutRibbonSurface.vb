@@ -73,7 +73,7 @@ Public Class UcSilaWorkspaceShortcutRibbonSurface
         End If
     End Sub
 
-    Public Sub BindShortcuts(shortcuts As IEnumerable(Of SilaWorkspaceShortcutDefinition), modules As IEnumerable(Of SilaWorkspaceModuleDefinition))
+    Public Sub BindShortcuts(shortcuts As IEnumerable(Of SilaWorkspaceShortcutDefinition), modules As IEnumerable(Of VelratoWorkspaceModuleDefinition))
         _shortcuts.Clear()
         ' Drops null, disallowed, routeless, module application and blank-caption shortcuts, then
         ' sorts by DisplayOrder and then by caption, case-insensitive in the current culture.

@@ -19,12 +19,12 @@ Public Class UcVelratoAttachments
     ''' is writable because the loader replaces it.
     ''' </summary>
     Public NotInheritable Class VelratoAttachmentTileItem
-        Public ReadOnly Property Entry As VelratoArchiveEntry
+        Public ReadOnly Property Entry As SilaArchiveEntry
         Public ReadOnly Property FileName As String
         Public ReadOnly Property TileDescription As String
         Public Property Thumbnail As Image
 
-        Public Sub New(ByVal entry As VelratoArchiveEntry, ByVal thumbnail As Image)
+        Public Sub New(ByVal entry As SilaArchiveEntry, ByVal thumbnail As Image)
             _Entry = entry
             FileName = entry.FileName
             Me.Thumbnail = thumbnail
@@ -33,7 +33,7 @@ Public Class UcVelratoAttachments
         End Sub
     End Class
 
-    Private ReadOnly staging As New VelratoArchiveStaging()
+    Private ReadOnly staging As New SilaArchiveStaging()
     Private ReadOnly items As New BindingList(Of VelratoAttachmentTileItem)()
     Private ReadOnly typeIcons As New Dictionary(Of String, Image)(StringComparer.OrdinalIgnoreCase)
     ''' <summary>
@@ -96,9 +96,9 @@ Public Class UcVelratoAttachments
         ApplyAvailability("")
     End Sub
 
-    Private Function CreateStore(ByVal docId As Long, ByVal docType As Long, ByVal source As String) As VelratoArchiveStore
+    Private Function CreateStore(ByVal docId As Long, ByVal docType As Long, ByVal source As String) As SilaArchiveStore
         ' A new store is made on each call, with the user number read at that moment.
-        Return New VelratoArchiveStore(MedicalClinicalSql.ConnectionString(), docId, docType, MedicalClinicalSql.UserNo()) With {.SourceKey = source}
+        Return New SilaArchiveStore(MedicalClinicalSql.ConnectionString(), docId, docType, MedicalClinicalSql.UserNo()) With {.SourceKey = source}
     End Function
 
     Private Async Sub ReloadAsync()
@@ -121,7 +121,7 @@ Public Class UcVelratoAttachments
         Dim docId = boundId
         Dim docType = boundType
         Dim source = boundSource
-        Dim rows As List(Of VelratoArchiveEntry) = Nothing
+        Dim rows As List(Of SilaArchiveEntry) = Nothing
         Try
             rows = Await Task.Run(Function() CreateStore(docId, docType, source).List())
         Catch ex As Exception
@@ -151,7 +151,7 @@ Public Class UcVelratoAttachments
              End Sub)
     End Sub
 
-    Private Sub Publish(ByVal rows As List(Of VelratoArchiveEntry))
+    Private Sub Publish(ByVal rows As List(Of SilaArchiveEntry))
         ' Owned thumbnails are freed before the list is cleared, while shared type icons are kept.
         DisposeItemThumbnails()
         loadingThumbnails.Clear()
@@ -315,7 +315,7 @@ Public Class UcVelratoAttachments
         If Not EnsureWritableContext() Then Return
         Dim path = staging.NewPath("صورة-" & DateTime.Now.ToString("yyyyMMdd-HHmmss") & ".png")
         source.Save(path, System.Drawing.Imaging.ImageFormat.Png)
-        Dim entry As New VelratoArchiveEntry() With {.FileName = System.IO.Path.GetFileName(path), .FileType = ".png", .FileGroup = "", .LocalPath = path, .LegacyImage = True, .SavedAt = DateTime.Now}
+        Dim entry As New SilaArchiveEntry() With {.FileName = System.IO.Path.GetFileName(path), .FileType = ".png", .FileGroup = "", .LocalPath = path, .LegacyImage = True, .SavedAt = DateTime.Now}
         Await SaveEntryAsync(entry)
     End Function
 
@@ -350,7 +350,7 @@ Public Class UcVelratoAttachments
     ''' <summary>
     ''' This does not check busy itself; its caller has already checked it.
     ''' </summary>
-    Private Async Function SaveEntryAsync(ByVal entry As VelratoArchiveEntry) As Task
+    Private Async Function SaveEntryAsync(ByVal entry As SilaArchiveEntry) As Task
         busy = True
         ApplyAvailability("جارٍ حفظ «" & entry.FileName & "»…")
         Try
@@ -362,7 +362,7 @@ Public Class UcVelratoAttachments
         ReloadAsync()
     End Function
 
-    Private Async Function SaveEntryCoreAsync(ByVal entry As VelratoArchiveEntry) As Task
+    Private Async Function SaveEntryCoreAsync(ByVal entry As SilaArchiveEntry) As Task
         Dim store = CreateStore(boundId, boundType, boundSource)
         entry.IDNumber = Await Task.Run(Function() store.Insert(entry))
         Try
@@ -376,7 +376,7 @@ Public Class UcVelratoAttachments
         ' Files that VelratoArchiveAudioPlayer.Supports accepts get no content preparation.
         entry.PrepareContent = Not VelratoArchiveAudioPlayer.Supports(entry.FileName)
         entry.PreparationChosen = True
-        Await VelratoArchivePreparation.QueueAsync(entry, Nothing, VelratoArchiveStorageKind.Document, Nothing)
+        Await VelratoArchivePreparation.QueueAsync(entry, Nothing, SilaArchiveStorageKind.Document, Nothing)
         If entry.PreparationError.Length > 0 Then StatusLabel.Text = entry.PreparationError
     End Function
 
@@ -438,7 +438,7 @@ Public Class UcVelratoAttachments
             busy = True
             ApplyAvailability("جارٍ فتح «" & item.FileName & "»…")
             Dim path = Await Task.Run(Function() Materialize(item.Entry))
-            Process.Start(New ProcessStartInfo(VelratoArchiveStaging.ExportForShell(path)) With {.UseShellExecute = True})
+            Process.Start(New ProcessStartInfo(SilaArchiveStaging.ExportForShell(path)) With {.UseShellExecute = True})
         Catch ex As Exception
             VelratoFailureDiagnostics.Capture(ex, "UcVelratoAttachments.OpenEntry", "", Nothing)
             offerSave = XtraMessageBox.Show(Me, "تعذر فتح الملف خارجيًا. قد لا يوجد برنامج مرتبط بهذا النوع أو منع ويندوز تشغيله." & vbCrLf & "هل تريد حفظ نسخة لاختيار البرنامج المناسب؟", "فتح خارجي", MessageBoxButtons.YesNo, MessageBoxIcon.Asterisk) = DialogResult.Yes
@@ -492,7 +492,7 @@ Public Class UcVelratoAttachments
     End Sub
 
     ' فتح الملف يتم دائمًا من نسخة في مساحة مؤقتة.
-    Private Function Materialize(ByVal entry As VelratoArchiveEntry) As String
+    Private Function Materialize(ByVal entry As SilaArchiveEntry) As String
         Dim path = staging.NewPath(entry.FileName)
         CreateStore(boundId, boundType, boundSource).ReadToFile(entry, path)
         ' This sets LocalPath on the shared entry and runs on a worker thread. Every call writes a

@@ -1,5 +1,5 @@
 Public Partial Class UcVelratoWorkspaceApplicationDashboardV3
-    Implements IVelratoWorkspaceDashboardView
+    Implements ISilaWorkspaceDashboardView
 
     Private Enum PendingFirstLoad
         None
@@ -7,11 +7,11 @@ Public Partial Class UcVelratoWorkspaceApplicationDashboardV3
         OnDemand
     End Enum
 
-    Public Event ReloadRequested As IVelratoWorkspaceDashboardView.ReloadRequestedEventHandler Implements IVelratoWorkspaceDashboardView.ReloadRequested
-    Public Event MovementReloadRequested As IVelratoWorkspaceDashboardView.MovementReloadRequestedEventHandler Implements IVelratoWorkspaceDashboardView.MovementReloadRequested
-    Public Event PageRequested As IVelratoWorkspaceDashboardView.PageRequestedEventHandler Implements IVelratoWorkspaceDashboardView.PageRequested
-    Public Event DetailRowRequested As IVelratoWorkspaceDashboardView.DetailRowRequestedEventHandler Implements IVelratoWorkspaceDashboardView.DetailRowRequested
-    Public Event DrilldownChanged As IVelratoWorkspaceDashboardView.DrilldownChangedEventHandler Implements IVelratoWorkspaceDashboardView.DrilldownChanged
+    Public Event ReloadRequested As ISilaWorkspaceDashboardView.ReloadRequestedEventHandler Implements ISilaWorkspaceDashboardView.ReloadRequested
+    Public Event MovementReloadRequested As ISilaWorkspaceDashboardView.MovementReloadRequestedEventHandler Implements ISilaWorkspaceDashboardView.MovementReloadRequested
+    Public Event PageRequested As ISilaWorkspaceDashboardView.PageRequestedEventHandler Implements ISilaWorkspaceDashboardView.PageRequested
+    Public Event DetailRowRequested As ISilaWorkspaceDashboardView.DetailRowRequestedEventHandler Implements ISilaWorkspaceDashboardView.DetailRowRequested
+    Public Event DrilldownChanged As ISilaWorkspaceDashboardView.DrilldownChangedEventHandler Implements ISilaWorkspaceDashboardView.DrilldownChanged
     Public Event CommandRequested(commandName As String)
 
     Private viewAccountCards As UcWorkspaceAccountCardsDashboard
@@ -25,7 +25,7 @@ Public Partial Class UcVelratoWorkspaceApplicationDashboardV3
     Private viewBranches As UcWorkspaceBranchesDashboard
     Private viewCommands As UcWorkspaceCommandsDashboard
 
-    Private _activeView As IVelratoWorkspaceDashboardView
+    Private _activeView As ISilaWorkspaceDashboardView
     Private _roomMovementReportCommand As VelratoWorkspaceCommandDefinition
     Private _deferViewCreation As Boolean
     Private _requestedProviderKey As String = String.Empty
@@ -176,12 +176,12 @@ Public Partial Class UcVelratoWorkspaceApplicationDashboardV3
         End If
     End Sub
 
-    Public ReadOnly Property ViewKind() As VelratoWorkspaceDashboardViewKind _
-        Implements IVelratoWorkspaceDashboardView.ViewKind
+    Public ReadOnly Property ViewKind() As SilaWorkspaceDashboardViewKind _
+        Implements ISilaWorkspaceDashboardView.ViewKind
         Get
             ' Before any view is chosen, this reports CommandsOnly, which matches the fallback
             ' view.
-            Return If(_activeView Is Nothing, VelratoWorkspaceDashboardViewKind.CommandsOnly, _activeView.ViewKind)
+            Return If(_activeView Is Nothing, SilaWorkspaceDashboardViewKind.CommandsOnly, _activeView.ViewKind)
         End Get
     End Property
 
@@ -253,7 +253,7 @@ Public Partial Class UcVelratoWorkspaceApplicationDashboardV3
     End Sub
 
     Public Sub InitializeDashboard(title As String, accentColor As Color, canViewAmounts As Boolean) _
-        Implements IVelratoWorkspaceDashboardView.InitializeDashboard
+        Implements ISilaWorkspaceDashboardView.InitializeDashboard
         _requestedTitle = title
         _requestedAccentColor = accentColor
         _requestedCanViewAmounts = canViewAmounts
@@ -268,27 +268,27 @@ Public Partial Class UcVelratoWorkspaceApplicationDashboardV3
     End Sub
 
     Public Function CreateContext(moduleDefinition As VelratoWorkspaceModuleDefinition) _
-        As VelratoWorkspaceModuleDashboardContext Implements IVelratoWorkspaceDashboardView.CreateContext
+        As VelratoWorkspaceModuleDashboardContext Implements ISilaWorkspaceDashboardView.CreateContext
         ' These calls need a real view, so they create it even under deferral and replay anything
         ' queued.
         EnsureView()
         Return ActiveView.CreateContext(moduleDefinition)
     End Function
 
-    Public Sub BindSnapshot(snapshot As VelratoWorkspaceModuleDashboardSnapshot) _
-        Implements IVelratoWorkspaceDashboardView.BindSnapshot
+    Public Sub BindSnapshot(snapshot As SilaWorkspaceModuleDashboardSnapshot) _
+        Implements ISilaWorkspaceDashboardView.BindSnapshot
         EnsureView()
         ActiveView.BindSnapshot(snapshot)
     End Sub
 
     Public Sub BindMovementPage(page As VelratoWorkspaceMovementPage) _
-        Implements IVelratoWorkspaceDashboardView.BindMovementPage
+        Implements ISilaWorkspaceDashboardView.BindMovementPage
         EnsureView()
         ActiveView.BindMovementPage(page)
     End Sub
 
     Public Sub SetLoading(isLoading As Boolean) _
-        Implements IVelratoWorkspaceDashboardView.SetLoading
+        Implements ISilaWorkspaceDashboardView.SetLoading
         If ViewPending Then
             _pendingLoading = isLoading
             Return
@@ -326,7 +326,7 @@ Public Partial Class UcVelratoWorkspaceApplicationDashboardV3
 
     Public Sub SetAccessState(state As VelratoWorkspaceDashboardAccessState, _
                               Optional message As String = Nothing) _
-        Implements IVelratoWorkspaceDashboardView.SetAccessState
+        Implements ISilaWorkspaceDashboardView.SetAccessState
         If ViewPending Then
             ' The flag separates an explicit Allowed state from the default, which is never
             ' replayed.
@@ -339,7 +339,7 @@ Public Partial Class UcVelratoWorkspaceApplicationDashboardV3
     End Sub
 
     Public Sub ShowError(message As String) _
-        Implements IVelratoWorkspaceDashboardView.ShowError
+        Implements ISilaWorkspaceDashboardView.ShowError
         If ViewPending Then
             _pendingError = message
             Return
@@ -362,7 +362,7 @@ Public Partial Class UcVelratoWorkspaceApplicationDashboardV3
     End Sub
 
     Public Sub ClearError() _
-        Implements IVelratoWorkspaceDashboardView.ClearError
+        Implements ISilaWorkspaceDashboardView.ClearError
         ' Both queued errors are cleared. A live view gets only ClearError.
         If ViewPending Then
             _pendingError = Nothing
@@ -432,7 +432,7 @@ Public Partial Class UcVelratoWorkspaceApplicationDashboardV3
         End Get
     End Property
 
-    Private ReadOnly Property ActiveView() As IVelratoWorkspaceDashboardView
+    Private ReadOnly Property ActiveView() As ISilaWorkspaceDashboardView
         Get
             ' Without deferral, the first access creates and activates the requested view. Unlike
             ' the public setters, it does not replay queued state.
@@ -532,7 +532,7 @@ Public Partial Class UcVelratoWorkspaceApplicationDashboardV3
     ''' settings are set here to match the pages. It is added to the page before its events are
     ''' attached.
     ''' </summary>
-    Private Function HostView(Of TView As {Control, IVelratoWorkspaceDashboardView})(view As TView, hostPage As DevExpress.XtraTab.XtraTabPage, viewName As String) As TView
+    Private Function HostView(Of TView As {Control, ISilaWorkspaceDashboardView})(view As TView, hostPage As DevExpress.XtraTab.XtraTabPage, viewName As String) As TView
         view.Dock = DockStyle.Fill
         view.Name = viewName
         view.RightToLeft = RightToLeft.Yes
@@ -542,12 +542,12 @@ Public Partial Class UcVelratoWorkspaceApplicationDashboardV3
         Return view
     End Function
 
-    Private Sub ActivateView(view As IVelratoWorkspaceDashboardView, page As DevExpress.XtraTab.XtraTabPage)
+    Private Sub ActivateView(view As ISilaWorkspaceDashboardView, page As DevExpress.XtraTab.XtraTabPage)
         _activeView = view
         viewsTabs.SelectedTabPage = page
     End Sub
 
-    Private Sub AttachView(view As IVelratoWorkspaceDashboardView)
+    Private Sub AttachView(view As ISilaWorkspaceDashboardView)
         AddHandler view.ReloadRequested, Sub()
                                              ' Every hosted view stays alive and subscribed after
                                              ' a switch. This check stops a hidden view's events

@@ -78,7 +78,7 @@ Public Class UcWorkspaceAccountCardsDashboard
         End If
     End Sub
 
-    Protected Overrides Sub EnrichContext(context As SilaWorkspaceModuleDashboardContext)
+    Protected Overrides Sub EnrichContext(context As VelratoWorkspaceModuleDashboardContext)
         MyBase.EnrichContext(context)
         If context Is Nothing Then
             Return

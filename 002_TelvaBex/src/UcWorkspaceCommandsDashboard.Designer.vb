@@ -20,7 +20,7 @@ Partial Class UcWorkspaceCommandsDashboard
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         SuspendLayout()
-        DashboardViewKind = VelratoWorkspaceDashboardViewKind.CommandsOnly
+        DashboardViewKind = SilaWorkspaceDashboardViewKind.CommandsOnly
         Name = "UcWorkspaceCommandsDashboard"
         Size = New Size(1180, 620)
         ResumeLayout(False)

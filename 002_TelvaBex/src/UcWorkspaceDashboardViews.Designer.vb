@@ -236,7 +236,7 @@ Partial Class UcWorkspaceBranchesDashboard
         '
         'UcWorkspaceBranchesDashboard
         '
-        Me.DashboardViewKind = TelvaBex.VelratoWorkspaceDashboardViewKind.Branches
+        Me.DashboardViewKind = TelvaBex.SilaWorkspaceDashboardViewKind.Branches
         Me.MetricSlotKeys = "BranchCount;NetRevenue;NetProfit;TopBranch;InterBranchDocs;Recon" &
     "cileDifferences"
         Me.Name = "UcWorkspaceBranchesDashboard"
@@ -405,7 +405,7 @@ Partial Class UcWorkspacePayrollDashboard
         '
         'UcWorkspacePayrollDashboard
         '
-        Me.DashboardViewKind = TelvaBex.VelratoWorkspaceDashboardViewKind.Payroll
+        Me.DashboardViewKind = TelvaBex.SilaWorkspaceDashboardViewKind.Payroll
         Me.MetricSlotKeys = "EmployeeCount;BaseSalary;Increase;Deduction;Net;Problems"
         Me.Name = "UcWorkspacePayrollDashboard"
         Me.Size = New System.Drawing.Size(1180, 620)

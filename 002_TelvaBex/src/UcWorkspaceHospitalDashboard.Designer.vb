@@ -56,7 +56,7 @@ Partial Class UcWorkspaceHospitalDashboard
         colDetail10.Visible = False
         colDetail11.Visible = False
         colDetail12.Visible = False
-        DashboardViewKind = VelratoWorkspaceDashboardViewKind.Hospital
+        DashboardViewKind = SilaWorkspaceDashboardViewKind.Hospital
         Name = "UcWorkspaceHospitalDashboard"
         Size = New Size(1180, 620)
         ResumeLayout(False)

@@ -28,13 +28,13 @@ Public Class UcWorkspaceInventoryDashboard
     Private _totalPages As Integer = 1
     Private _drilldownKey As String = String.Empty
     Private _drilldownValue As String = String.Empty
-    Private _analysisDimension As VelratoInventoryAnalysisDimension = VelratoInventoryAnalysisDimension.IncomingOutgoingDaily
+    Private _analysisDimension As SilaInventoryAnalysisDimension = SilaInventoryAnalysisDimension.IncomingOutgoingDaily
     Private _trendBinding As New VelratoWorkspaceChartBindingDefinition
     Private _trendRows As New DataTable
     Private _accessState As VelratoWorkspaceDashboardAccessState = VelratoWorkspaceDashboardAccessState.Allowed
     Private _accessMessage As String = String.Empty
     Private _committedDateRangeSelection As VelratoWorkspaceDateRangeSelection
-    Private ReadOnly _firstLoad As VelratoWorkspaceFirstLoadPlaceholder
+    Private ReadOnly _firstLoad As SilaWorkspaceFirstLoadPlaceholder
     Private _hasBoundAnalyticsContent As Boolean
 
 #End Region
@@ -47,7 +47,7 @@ Public Class UcWorkspaceInventoryDashboard
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
-        _firstLoad = New VelratoWorkspaceFirstLoadPlaceholder(Me)
+        _firstLoad = New SilaWorkspaceFirstLoadPlaceholder(Me)
         ' UserLookAndFeel.Default is shared and outlives this control. The handler is removed in
         ' Disposed, so the control is not kept alive or restyled after disposal.
         AddHandler UserLookAndFeel.Default.StyleChanged, AddressOf WorkspaceThemeChanged
@@ -150,7 +150,7 @@ Public Class UcWorkspaceInventoryDashboard
         Dim defaultRange = VelratoWorkspaceDateRangeHelper.CurrentWeek(Nothing)
         workspaceFilterBar.SetDateRange(defaultRange.FromDate, defaultRange.ToDate, defaultRange.PeriodKey)
         _committedDateRangeSelection = workspaceFilterBar.CurrentDateRangeSelection
-        workspaceFilterBar.ApplyCapabilities(New VelratoWorkspaceDashboardCapabilities() With {
+        workspaceFilterBar.ApplyCapabilities(New SilaWorkspaceDashboardCapabilities() With {
             .SupportsDateRange = True,
             .SupportsStoreFilter = True,
             .SupportsSearch = True
@@ -209,7 +209,7 @@ Public Class UcWorkspaceInventoryDashboard
         End Get
     End Property
 
-    Public Function CreateContext(Optional pageIndex As Integer = -1, Optional selection As VelratoWorkspaceDateRangeSelection = Nothing) As VelratoInventoryWorkspaceContext
+    Public Function CreateContext(Optional pageIndex As Integer = -1, Optional selection As VelratoWorkspaceDateRangeSelection = Nothing) As SilaInventoryWorkspaceContext
         Dim resolvedSelection = If(selection, CurrentDateRangeSelection)
         Dim fromDate = resolvedSelection.FromDate
         Dim toDate = resolvedSelection.ToDate
@@ -221,7 +221,7 @@ Public Class UcWorkspaceInventoryDashboard
             toDate = t
         End If
 
-        Return New VelratoInventoryWorkspaceContext() With {
+        Return New SilaInventoryWorkspaceContext() With {
             .FromDate = fromDate.Date,
             .ToDate = toDate.Date,
             .PeriodKey = resolvedSelection.PeriodKey,
@@ -468,9 +468,9 @@ Public Class UcWorkspaceInventoryDashboard
 
         ' The outgoing series appears only in the incoming/outgoing view and only when the table
         ' carries its column.
-        Dim showOutgoingSeries = _analysisDimension = VelratoInventoryAnalysisDimension.IncomingOutgoingDaily AndAlso table.Columns.Contains("OutgoingMovementCount")
+        Dim showOutgoingSeries = _analysisDimension = SilaInventoryAnalysisDimension.IncomingOutgoingDaily AndAlso table.Columns.Contains("OutgoingMovementCount")
         ' The two daily views draw lines. Every other view draws side-by-side bars.
-        If _analysisDimension = VelratoInventoryAnalysisDimension.IncomingOutgoingDaily OrElse _analysisDimension = VelratoInventoryAnalysisDimension.MovementCountDaily Then
+        If _analysisDimension = SilaInventoryAnalysisDimension.IncomingOutgoingDaily OrElse _analysisDimension = SilaInventoryAnalysisDimension.MovementCountDaily Then
             seriesIncoming.View = New LineSeriesView()
             seriesOutgoing.View = New LineSeriesView()
         Else
@@ -478,8 +478,8 @@ Public Class UcWorkspaceInventoryDashboard
             seriesOutgoing.View = New SideBySideBarSeriesView()
         End If
 
-        Dim incomingName = If(_analysisDimension = VelratoInventoryAnalysisDimension.IncomingOutgoingDaily, "حركات الوارد",
-                             If(_analysisDimension = VelratoInventoryAnalysisDimension.StockValueByStore, "قيمة المخزون", "عدد البنود"))
+        Dim incomingName = If(_analysisDimension = SilaInventoryAnalysisDimension.IncomingOutgoingDaily, "حركات الوارد",
+                             If(_analysisDimension = SilaInventoryAnalysisDimension.StockValueByStore, "قيمة المخزون", "عدد البنود"))
         Dim seriesBindings As New List(Of VelratoWorkspaceChartSeriesBinding) From {
             New VelratoWorkspaceChartSeriesBinding() With {
                 .Series = seriesIncoming,
@@ -665,13 +665,13 @@ Public Class UcWorkspaceInventoryDashboard
 
 #Region " Analysis dimension buttons "
 
-    Private Sub SetAnalysisDimension(dimension As VelratoInventoryAnalysisDimension, Optional forceReload As Boolean = False)
+    Private Sub SetAnalysisDimension(dimension As SilaInventoryAnalysisDimension, Optional forceReload As Boolean = False)
         Dim changed = _analysisDimension <> dimension
         ' The buttons pass forceReload, so clicking the already-checked view still reloads it.
         If Not changed AndAlso Not forceReload Then Return
         ' The value view is refused without permission to view amounts. This repeats the check
         ' behind hiding its button.
-        If dimension = VelratoInventoryAnalysisDimension.StockValueByStore AndAlso Not _canViewAmounts Then Return
+        If dimension = SilaInventoryAnalysisDimension.StockValueByStore AndAlso Not _canViewAmounts Then Return
         _analysisDimension = dimension
         ' The drilldown is cleared only when the view really changes, because its key belongs to
         ' the previous view's arguments.
@@ -681,31 +681,31 @@ Public Class UcWorkspaceInventoryDashboard
     End Sub
 
     Private Sub btnInventoryDaily_Click(sender As Object, e As EventArgs) Handles btnInventoryDaily.Click
-        SetAnalysisDimension(VelratoInventoryAnalysisDimension.IncomingOutgoingDaily, True)
+        SetAnalysisDimension(SilaInventoryAnalysisDimension.IncomingOutgoingDaily, True)
     End Sub
 
     Private Sub btnInventoryMovementCount_Click(sender As Object, e As EventArgs) Handles btnInventoryMovementCount.Click
-        SetAnalysisDimension(VelratoInventoryAnalysisDimension.MovementCountDaily, True)
+        SetAnalysisDimension(SilaInventoryAnalysisDimension.MovementCountDaily, True)
     End Sub
 
     Private Sub btnInventoryStore_Click(sender As Object, e As EventArgs) Handles btnInventoryStore.Click
-        SetAnalysisDimension(VelratoInventoryAnalysisDimension.ByStore, True)
+        SetAnalysisDimension(SilaInventoryAnalysisDimension.ByStore, True)
     End Sub
 
     Private Sub btnInventoryDocumentType_Click(sender As Object, e As EventArgs) Handles btnInventoryDocumentType.Click
-        SetAnalysisDimension(VelratoInventoryAnalysisDimension.ByDocumentType, True)
+        SetAnalysisDimension(SilaInventoryAnalysisDimension.ByDocumentType, True)
     End Sub
 
     Private Sub btnInventoryItems_Click(sender As Object, e As EventArgs) Handles btnInventoryItems.Click
-        SetAnalysisDimension(VelratoInventoryAnalysisDimension.TopMovingItems, True)
+        SetAnalysisDimension(SilaInventoryAnalysisDimension.TopMovingItems, True)
     End Sub
 
     Private Sub btnInventoryStatus_Click(sender As Object, e As EventArgs) Handles btnInventoryStatus.Click
-        SetAnalysisDimension(VelratoInventoryAnalysisDimension.StockStatus, True)
+        SetAnalysisDimension(SilaInventoryAnalysisDimension.StockStatus, True)
     End Sub
 
     Private Sub btnInventoryValue_Click(sender As Object, e As EventArgs) Handles btnInventoryValue.Click
-        SetAnalysisDimension(VelratoInventoryAnalysisDimension.StockValueByStore, True)
+        SetAnalysisDimension(SilaInventoryAnalysisDimension.StockValueByStore, True)
     End Sub
 
 #End Region

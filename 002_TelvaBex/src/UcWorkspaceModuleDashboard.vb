@@ -37,7 +37,7 @@ Public Class UcWorkspaceModuleDashboard
     Private _dashboardViewKind As SilaWorkspaceDashboardViewKind = SilaWorkspaceDashboardViewKind.CommandsOnly
     Private _accessState As SilaWorkspaceDashboardAccessState = SilaWorkspaceDashboardAccessState.Allowed
     Private _accessMessage As String = String.Empty
-    Private _committedDateRangeSelection As SilaWorkspaceDateRangeSelection
+    Private _committedDateRangeSelection As VelratoWorkspaceDateRangeSelection
     Private ReadOnly _firstLoad As SilaWorkspaceFirstLoadPlaceholder
     Private _hasBoundAnalyticsContent As Boolean
 
@@ -205,7 +205,7 @@ Public Class UcWorkspaceModuleDashboard
         End If
     End Sub
 
-    Public ReadOnly Property CurrentDateRangeSelection As SilaWorkspaceDateRangeSelection
+    Public ReadOnly Property CurrentDateRangeSelection As VelratoWorkspaceDateRangeSelection
         Get
             ' Before the first commit, this falls back to the filter bar's current selection and
             ' keeps it.
@@ -216,7 +216,7 @@ Public Class UcWorkspaceModuleDashboard
         End Get
     End Property
 
-    Public Sub ApplyCommittedDateRangeSelection(selection As SilaWorkspaceDateRangeSelection)
+    Public Sub ApplyCommittedDateRangeSelection(selection As VelratoWorkspaceDateRangeSelection)
         ' A null selection is ignored and the previous range is kept.
         If selection IsNot Nothing Then
             _committedDateRangeSelection = selection
@@ -237,9 +237,9 @@ Public Class UcWorkspaceModuleDashboard
     ''' The context uses the committed date range, not the filter bar's unsaved edits. EnrichContext
     ''' runs last, so overrides can read or replace any base value.
     ''' </summary>
-    Public Overridable Function CreateContext(moduleDefinition As SilaWorkspaceModuleDefinition) As SilaWorkspaceModuleDashboardContext Implements ISilaWorkspaceDashboardView.CreateContext
+    Public Overridable Function CreateContext(moduleDefinition As VelratoWorkspaceModuleDefinition) As VelratoWorkspaceModuleDashboardContext Implements ISilaWorkspaceDashboardView.CreateContext
         Dim dateRange = CurrentDateRangeSelection
-        Dim context As New SilaWorkspaceModuleDashboardContext With {
+        Dim context As New VelratoWorkspaceModuleDashboardContext With {
             .ModuleKey = If(moduleDefinition Is Nothing, String.Empty, moduleDefinition.Key),
             .DashboardProviderKey = If(moduleDefinition Is Nothing, String.Empty, moduleDefinition.DashboardProviderKey),
             .FromDate = dateRange.FromDate,
@@ -258,7 +258,7 @@ Public Class UcWorkspaceModuleDashboard
         Return context
     End Function
 
-    Protected Overridable Sub EnrichContext(context As SilaWorkspaceModuleDashboardContext)
+    Protected Overridable Sub EnrichContext(context As VelratoWorkspaceModuleDashboardContext)
     End Sub
 
     Protected Overridable Sub OnAmountsVisibilityChanged(canViewAmounts As Boolean)
@@ -283,7 +283,7 @@ Public Class UcWorkspaceModuleDashboard
 
         ' Every collection and message is normalized first, so the code below can dereference them
         ' without null checks.
-        snapshot.Metrics = If(snapshot.Metrics, New List(Of SilaWorkspaceMetric)())
+        snapshot.Metrics = If(snapshot.Metrics, New List(Of VelratoWorkspaceMetric)())
         snapshot.ChartRows = If(snapshot.ChartRows, New DataTable())
         snapshot.DetailRows = If(snapshot.DetailRows, New DataTable())
         snapshot.Alerts = If(snapshot.Alerts, New DataTable())
@@ -334,7 +334,7 @@ Public Class UcWorkspaceModuleDashboard
         ' that size. With zero rows the page size floors at 1.
         _detailColumnDefinitions = If(snapshot.DetailColumns, New List(Of SilaWorkspaceGridColumnDefinition)())
         If snapshot.DetailRows IsNot Nothing AndAlso snapshot.DetailRows.Columns.Count > 0 Then
-            BindMovementPage(New SilaWorkspaceMovementPage With {
+            BindMovementPage(New VelratoWorkspaceMovementPage With {
                 .Rows = snapshot.DetailRows,
                 .TotalRows = snapshot.DetailRows.Rows.Count,
                 .PageIndex = 1,
@@ -390,9 +390,9 @@ Public Class UcWorkspaceModuleDashboard
         lblEmpty.Text = If(String.IsNullOrWhiteSpace(snapshot.EmptyMessage), "لا توجد بيانات ضمن الفترة المحددة.", snapshot.EmptyMessage)
     End Sub
 
-    Public Sub BindMovementPage(page As SilaWorkspaceMovementPage) Implements ISilaWorkspaceDashboardView.BindMovementPage
+    Public Sub BindMovementPage(page As VelratoWorkspaceMovementPage) Implements ISilaWorkspaceDashboardView.BindMovementPage
         If page Is Nothing Then
-            page = New SilaWorkspaceMovementPage()
+            page = New VelratoWorkspaceMovementPage()
         End If
 
         HideFirstLoadPresentation()
@@ -445,10 +445,10 @@ Public Class UcWorkspaceModuleDashboard
         lblAlertsEmpty.Visible = alerts Is Nothing OrElse alerts.Rows.Count = 0
     End Sub
 
-    Private Sub BindMetrics(metrics As IEnumerable(Of SilaWorkspaceMetric))
+    Private Sub BindMetrics(metrics As IEnumerable(Of VelratoWorkspaceMetric))
         ' Sensitive metrics are dropped entirely when amounts are hidden, so they never take a
         ' slot.
-        Dim visibleMetrics = If(metrics, Enumerable.Empty(Of SilaWorkspaceMetric)()) _
+        Dim visibleMetrics = If(metrics, Enumerable.Empty(Of VelratoWorkspaceMetric)()) _
             .Where(Function(metric) metric IsNot Nothing AndAlso metric.IsVisible AndAlso (Not metric.Sensitive OrElse _canViewAmounts)) _
             .ToList()
         Dim cards = {pnlMetric1, pnlMetric2, pnlMetric3, pnlMetric4, pnlMetric5, pnlMetric6}
@@ -461,7 +461,7 @@ Public Class UcWorkspaceModuleDashboard
         ' not removed, so one metric can fill several slots.
         If _metricSlotKeyValues.Any(Function(key) key.Length > 0) Then
             For index = 0 To cards.Length - 1
-                Dim visibleMetric As SilaWorkspaceMetric = Nothing
+                Dim visibleMetric As VelratoWorkspaceMetric = Nothing
                 If index < _metricSlotKeyValues.Length Then
                     Dim allowedKeys = _metricSlotKeyValues(index).Split("|"c).Select(Function(key) key.Trim()).Where(Function(key) key.Length > 0)
                     visibleMetric = visibleMetrics.FirstOrDefault(
@@ -656,14 +656,14 @@ Public Class UcWorkspaceModuleDashboard
     End Sub
 
 
-    Private Function FormatMetric(metric As SilaWorkspaceMetric) As String
+    Private Function FormatMetric(metric As VelratoWorkspaceMetric) As String
         If metric Is Nothing Then
             Return String.Empty
-        ElseIf metric.Kind = SilaWorkspaceMetricKind.Amount Then
-            Return If(_canViewAmounts AndAlso metric.Availability = SilaWorkspaceMetricAvailability.Available, metric.Value.ToString("N2", CultureInfo.CurrentCulture), String.Empty)
-        ElseIf metric.Kind = SilaWorkspaceMetricKind.Percentage Then
+        ElseIf metric.Kind = VelratoWorkspaceMetricKind.Amount Then
+            Return If(_canViewAmounts AndAlso metric.Availability = VelratoWorkspaceMetricAvailability.Available, metric.Value.ToString("N2", CultureInfo.CurrentCulture), String.Empty)
+        ElseIf metric.Kind = VelratoWorkspaceMetricKind.Percentage Then
             Return metric.Value.ToString("N1", CultureInfo.CurrentCulture) & "%"
-        ElseIf metric.Kind = SilaWorkspaceMetricKind.Quantity Then
+        ElseIf metric.Kind = VelratoWorkspaceMetricKind.Quantity Then
             Return metric.Value.ToString("N2", CultureInfo.CurrentCulture)
         End If
         Return metric.Value.ToString("N0", CultureInfo.CurrentCulture)
@@ -707,7 +707,7 @@ Public Class UcWorkspaceModuleDashboard
         Return True
     End Function
 
-    Private Sub workspaceFilterBar_DateRangeCommitted(selection As SilaWorkspaceDateRangeSelection) Handles workspaceFilterBar.DateRangeCommitted
+    Private Sub workspaceFilterBar_DateRangeCommitted(selection As VelratoWorkspaceDateRangeSelection) Handles workspaceFilterBar.DateRangeCommitted
         ' The selection is stored even when invalid or denied; a reload is raised only for a valid
         ' range while access is allowed.
         _committedDateRangeSelection = selection
@@ -737,7 +737,7 @@ Public Class UcWorkspaceModuleDashboard
         RaiseEvent MovementReloadRequested()
     End Sub
 
-    Private Sub MetricCard_Invoked(metric As SilaWorkspaceMetric) Handles pnlMetric1.MetricInvoked,
+    Private Sub MetricCard_Invoked(metric As VelratoWorkspaceMetric) Handles pnlMetric1.MetricInvoked,
                                                                          pnlMetric2.MetricInvoked,
                                                                          pnlMetric3.MetricInvoked,
                                                                          pnlMetric4.MetricInvoked,
@@ -750,7 +750,7 @@ Public Class UcWorkspaceModuleDashboard
         ApplyDrilldown(metric.DrilldownKey, metric.DrilldownValue, metric.Caption)
     End Sub
 
-    Private Sub MetricCard_DetailRequested(metric As SilaWorkspaceMetric) Handles pnlMetric1.MetricDetailRequested,
+    Private Sub MetricCard_DetailRequested(metric As VelratoWorkspaceMetric) Handles pnlMetric1.MetricDetailRequested,
                                                                                  pnlMetric2.MetricDetailRequested,
                                                                                  pnlMetric3.MetricDetailRequested,
                                                                                  pnlMetric4.MetricDetailRequested,

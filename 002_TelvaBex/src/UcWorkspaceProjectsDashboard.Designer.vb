@@ -154,7 +154,7 @@ Partial Class UcWorkspaceProjectsDashboard
         '
         'UcWorkspaceProjectsDashboard
         '
-        Me.DashboardViewKind = VelratoWorkspaceDashboardViewKind.Projects
+        Me.DashboardViewKind = SilaWorkspaceDashboardViewKind.Projects
         Me.MetricSlotKeys = "ActiveProjects;LateProjects;NetRevenue;TotalCost;NetProfit;OverBudget"
         Me.Name = "UcWorkspaceProjectsDashboard"
         Me.Size = New System.Drawing.Size(1180, 620)

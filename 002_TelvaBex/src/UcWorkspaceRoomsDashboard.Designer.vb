@@ -104,7 +104,7 @@ Partial Class UcWorkspaceRoomsDashboard
         colDetail10.Visible = False
         colDetail11.Visible = False
         colDetail12.Visible = False
-        DashboardViewKind = VelratoWorkspaceDashboardViewKind.Rooms
+        DashboardViewKind = SilaWorkspaceDashboardViewKind.Rooms
         MetricSlotKeys = "AvailableRooms;PreliminaryRooms;OccupiedRooms;OccupancyRate;UnavailableRooms;OverdueRooms"
         Name = "UcWorkspaceRoomsDashboard"
         Size = New Size(1180, 620)

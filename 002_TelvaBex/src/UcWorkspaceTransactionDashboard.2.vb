@@ -52,7 +52,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
 
     Public Sub New()
         InitializeComponent()
-        _firstLoad = New VelratoWorkspaceFirstLoadPlaceholder(Me)
+        _firstLoad = New SilaWorkspaceFirstLoadPlaceholder(Me)
         AddHandler UserLookAndFeel.Default.StyleChanged, AddressOf WorkspaceThemeChanged
         ApplyWorkspaceTheme()
         ApplyMetricStripLayout()

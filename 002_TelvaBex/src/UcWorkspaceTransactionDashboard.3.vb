@@ -88,7 +88,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
         End Set
     End Property
 
-    Public Sub InitializeDashboard(mode As SilaWorkspaceDashboardMode, canViewAmounts As Boolean)
+    Public Sub InitializeDashboard(mode As VelratoWorkspaceDashboardMode, canViewAmounts As Boolean)
         _mode = mode
         _canViewAmounts = canViewAmounts
 
@@ -106,7 +106,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
 
         _currentPage = 1
         ' Trend dimension buttons are shown only for Sales, Purchases and Receipts.
-        pnlTrendDimensions.Visible = mode = SilaWorkspaceDashboardMode.Sales OrElse mode = SilaWorkspaceDashboardMode.Purchases OrElse mode = SilaWorkspaceDashboardMode.Receipts
+        pnlTrendDimensions.Visible = mode = VelratoWorkspaceDashboardMode.Sales OrElse mode = VelratoWorkspaceDashboardMode.Purchases OrElse mode = VelratoWorkspaceDashboardMode.Receipts
         btnTrendDaily.Checked = True
         btnTrendHourly.Checked = False
         btnTrendWeekday.Checked = False
@@ -115,12 +115,12 @@ Partial Public Class UcWorkspaceTransactionDashboard
         btnDimensionPayment.Checked = False
         ' In Receipts mode this button is captioned as the counter account rather than the payment
         ' method.
-        btnDimensionPayment.Text = If(mode = SilaWorkspaceDashboardMode.Receipts, "الحساب المقابل", "وسيلة الدفع")
+        btnDimensionPayment.Text = If(mode = VelratoWorkspaceDashboardMode.Receipts, "الحساب المقابل", "وسيلة الدفع")
         btnPrimaryAnalysis.Checked = True
         btnSecondaryAnalysis.Checked = False
         btnSecondaryAnalysis.Visible = False
         splitAccountAnalysis.PanelVisibility = DevExpress.XtraEditors.SplitPanelVisibility.Panel1
-        _invoiceAnalysisDimension = SilaWorkspaceInvoiceAnalysisDimension.Daily
+        _invoiceAnalysisDimension = VelratoWorkspaceInvoiceAnalysisDimension.Daily
         ApplyMetricSlotKeys()
         ConfigureMovementColumns()
         _initialized = True
@@ -147,7 +147,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
         End Get
     End Property
 
-    Public ReadOnly Property CurrentDateRangeSelection As SilaWorkspaceDateRangeSelection
+    Public ReadOnly Property CurrentDateRangeSelection As VelratoWorkspaceDateRangeSelection
         Get
             ' Until a selection is committed, the filter bar's current selection is taken and kept
             ' as the committed one.
@@ -159,7 +159,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
         End Get
     End Property
 
-    Public Sub ApplyCommittedDateRangeSelection(selection As SilaWorkspaceDateRangeSelection)
+    Public Sub ApplyCommittedDateRangeSelection(selection As VelratoWorkspaceDateRangeSelection)
         ' Nothing is ignored, so the previous committed range stays in effect.
         If selection IsNot Nothing Then
             _committedDateRangeSelection = selection
@@ -190,7 +190,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
     ''' one. For example, on page 3, CreateContext(t) gives PageIndex 3 and CreateContext(t, 5)
     ''' gives 5.
     ''' </summary>
-    Public Function CreateContext(documentType As Integer, Optional pageIndex As Integer = 0, Optional selection As SilaWorkspaceDateRangeSelection = Nothing) As SilaWorkspaceDashboardContext
+    Public Function CreateContext(documentType As Integer, Optional pageIndex As Integer = 0, Optional selection As VelratoWorkspaceDateRangeSelection = Nothing) As SilaWorkspaceDashboardContext
         Dim appliedSelection = If(selection, CurrentDateRangeSelection)
         Return New SilaWorkspaceDashboardContext With {
             .Mode = _mode,
@@ -298,13 +298,13 @@ Partial Public Class UcWorkspaceTransactionDashboard
         pnlError.Visible = False
     End Sub
 
-    Public Sub BindAnalytics(snapshot As SilaWorkspaceDashboardSnapshot, documentCaption As String)
+    Public Sub BindAnalytics(snapshot As VelratoWorkspaceDashboardSnapshot, documentCaption As String)
         ' While access is Denied, results that arrive later are dropped so they cannot repaint
         ' data.
         If _accessState = SilaWorkspaceDashboardAccessState.Denied Then
             Return
         End If
-        If snapshot Is Nothing Then snapshot = New SilaWorkspaceDashboardSnapshot()
+        If snapshot Is Nothing Then snapshot = New VelratoWorkspaceDashboardSnapshot()
         _accessState = SilaWorkspaceDashboardAccessState.Allowed
         HideFirstLoadPresentation()
         workspaceFilterBar.SetDataAccessEnabled(True, Nothing)
@@ -330,7 +330,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
                 Continue For
             End If
 
-            Dim metric As SilaWorkspaceMetric = Nothing
+            Dim metric As VelratoWorkspaceMetric = Nothing
             ' Slots past the configured keys bind Nothing. Within a slot, keys are tried left to
             ' right, so "A|B" uses B only when A is absent.
             If index < slotKeys.Length Then
@@ -357,7 +357,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
 
         ' Stock and manufacturing show counts, which stay visible without amount permission.
         ' Amounts need both the column and permission.
-        Dim usesMovementCount = _mode = SilaWorkspaceDashboardMode.StockDocuments OrElse _mode = SilaWorkspaceDashboardMode.Manufacturing
+        Dim usesMovementCount = _mode = VelratoWorkspaceDashboardMode.StockDocuments OrElse _mode = VelratoWorkspaceDashboardMode.Manufacturing
         colTopValue.FieldName = If(usesMovementCount, "MovementCount", "TotalValue")
         colTopValue.Visible = snapshot.TopAccounts.Columns.Contains(colTopValue.FieldName) AndAlso (_canViewAmounts OrElse usesMovementCount)
         colTopValue.OptionsColumn.ShowInCustomizationForm = colTopValue.Visible

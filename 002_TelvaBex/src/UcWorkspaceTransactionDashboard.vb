@@ -54,7 +54,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
     Private _initialized As Boolean
     ' The filter bar may receive preset/reset events while the user is editing.
     ' Keep that draft separate from the range committed to analytics.
-    Private _committedDateRangeSelection As SilaWorkspaceDateRangeSelection
+    Private _committedDateRangeSelection As VelratoWorkspaceDateRangeSelection
     Private _analyticsStacked As Boolean
     ''' <summary>
     ''' This is ReadOnly with no initializer, so only a constructor of this class can assign it.

@@ -14,9 +14,9 @@ Public Class UcWorkspaceTransactionDashboardHost
     ''' <summary>
     ''' Used until InitializeDashboard is called, so an early EnsureView builds the invoices view.
     ''' </summary>
-    Private _requestedMode As SilaWorkspaceDashboardMode = SilaWorkspaceDashboardMode.Sales
+    Private _requestedMode As VelratoWorkspaceDashboardMode = VelratoWorkspaceDashboardMode.Sales
     Private _requestedCanViewAmounts As Boolean = True
-    Private _pendingSelection As SilaWorkspaceDateRangeSelection
+    Private _pendingSelection As VelratoWorkspaceDateRangeSelection
     Private _pendingAccessStateSet As Boolean
     Private _pendingAccessState As SilaWorkspaceDashboardAccessState = SilaWorkspaceDashboardAccessState.Allowed
     Private _pendingAccessMessage As String
@@ -136,13 +136,13 @@ Public Class UcWorkspaceTransactionDashboardHost
         End Get
     End Property
 
-    Public ReadOnly Property CurrentDateRangeSelection() As SilaWorkspaceDateRangeSelection
+    Public ReadOnly Property CurrentDateRangeSelection() As VelratoWorkspaceDateRangeSelection
         Get
             Return If(ViewPending, _pendingSelection, ActiveView.CurrentDateRangeSelection)
         End Get
     End Property
 
-    Public Sub ApplyCommittedDateRangeSelection(selection As SilaWorkspaceDateRangeSelection)
+    Public Sub ApplyCommittedDateRangeSelection(selection As VelratoWorkspaceDateRangeSelection)
         If ViewPending Then
             ' Nothing does not clear a remembered selection while pending; the earlier one is
             ' kept.
@@ -172,7 +172,7 @@ Public Class UcWorkspaceTransactionDashboardHost
         End Get
     End Property
 
-    Public Sub InitializeDashboard(mode As SilaWorkspaceDashboardMode, canViewAmounts As Boolean)
+    Public Sub InitializeDashboard(mode As VelratoWorkspaceDashboardMode, canViewAmounts As Boolean)
         _requestedMode = mode
         _requestedCanViewAmounts = canViewAmounts
         _initializeRequested = True
@@ -263,12 +263,12 @@ Public Class UcWorkspaceTransactionDashboardHost
     ''' <summary>
     ''' Binding data always creates the view, which also replays any remembered state first.
     ''' </summary>
-    Public Sub BindAnalytics(snapshot As SilaWorkspaceDashboardSnapshot, documentCaption As String)
+    Public Sub BindAnalytics(snapshot As VelratoWorkspaceDashboardSnapshot, documentCaption As String)
         EnsureView()
         ActiveView.BindAnalytics(snapshot, documentCaption)
     End Sub
 
-    Public Sub BindMovement(page As SilaWorkspaceMovementPage, documentCaption As String)
+    Public Sub BindMovement(page As VelratoWorkspaceMovementPage, documentCaption As String)
         EnsureView()
         ActiveView.BindMovement(page, documentCaption)
     End Sub
@@ -287,9 +287,9 @@ Public Class UcWorkspaceTransactionDashboardHost
         End Get
     End Property
 
-    Private Function PendingRange() As SilaWorkspaceDateRange
+    Private Function PendingRange() As VelratoWorkspaceDateRange
         If _pendingSelection IsNot Nothing Then
-            Return New SilaWorkspaceDateRange With {
+            Return New VelratoWorkspaceDateRange With {
                 .FromDate = _pendingSelection.FromDate,
                 .ToDate = _pendingSelection.ToDate,
                 .PeriodKey = _pendingSelection.PeriodKey
@@ -309,15 +309,15 @@ Public Class UcWorkspaceTransactionDashboardHost
     ''' Each view is created once and reused on later switches. Case Else sends Sales, the default
     ''' requested mode, and any other mode to the invoices view.
     ''' </summary>
-    Private Sub ActivateMode(mode As SilaWorkspaceDashboardMode)
+    Private Sub ActivateMode(mode As VelratoWorkspaceDashboardMode)
         Select Case mode
-            Case SilaWorkspaceDashboardMode.Manufacturing
+            Case VelratoWorkspaceDashboardMode.Manufacturing
                 If _viewManufacturing Is Nothing Then
                     _viewManufacturing = New UcWorkspaceManufacturingDashboard()
                     HostView(_viewManufacturing, pageManufacturing, "viewManufacturing")
                 End If
                 ActivateView(_viewManufacturing, pageManufacturing)
-            Case SilaWorkspaceDashboardMode.StockDocuments
+            Case VelratoWorkspaceDashboardMode.StockDocuments
                 If _viewStockDocuments Is Nothing Then
                     _viewStockDocuments = New UcWorkspaceStockDocumentsDashboard()
                     HostView(_viewStockDocuments, pageStockDocuments, "viewStockDocuments")

@@ -7,33 +7,33 @@ Imports System.Threading
 ''' </summary>
 Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
     Inherits VelratoWorkspaceModuleDashboardProviderBase
-    Implements IVelratoWorkspacePagedModuleDashboardProvider
+    Implements ISilaWorkspacePagedModuleDashboardProvider
 
     ''' <summary>
     ''' A missing context or blank key yields BusinessClassification. Parsing ignores case and
     ''' surrounding spaces.
     ''' </summary>
     Private Shared Function ResolveAnalysisDimension(
-        context As VelratoWorkspaceModuleDashboardContext) As VelratoAccountCardsAnalysisDimension
+        context As VelratoWorkspaceModuleDashboardContext) As SilaAccountCardsAnalysisDimension
 
         Dim key As String =
             If(context IsNot Nothing, If(context.AnalysisDimensionKey, String.Empty), String.Empty)
-        Dim parsed As VelratoAccountCardsAnalysisDimension
-        If [Enum].TryParse(Of VelratoAccountCardsAnalysisDimension)(key.Trim(), True, parsed) Then
+        Dim parsed As SilaAccountCardsAnalysisDimension
+        If [Enum].TryParse(Of SilaAccountCardsAnalysisDimension)(key.Trim(), True, parsed) Then
             Return parsed
         End If
-        Return VelratoAccountCardsAnalysisDimension.BusinessClassification
+        Return SilaAccountCardsAnalysisDimension.BusinessClassification
     End Function
 
     Private Shared Function GetAnalysisDimensionExpression(
-        dimension As VelratoAccountCardsAnalysisDimension) As String
+        dimension As SilaAccountCardsAnalysisDimension) As String
 
         Select Case dimension
-            Case VelratoAccountCardsAnalysisDimension.AccountType
+            Case SilaAccountCardsAnalysisDimension.AccountType
                 ' NULL, empty and whitespace-only values collapse into one placeholder label, so
                 ' they group together.
                 Return "ISNULL(NULLIF(LTRIM(RTRIM(t.TreeType)),N''),N'غير محدد')"
-            Case VelratoAccountCardsAnalysisDimension.AccountGroup
+            Case SilaAccountCardsAnalysisDimension.AccountGroup
                 Return "ISNULL(NULLIF(LTRIM(RTRIM(t.TreeGroup)),N''),N'غير مصنف')"
             Case Else
                 Return "ca.BusinessCategory"
@@ -41,12 +41,12 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
     End Function
 
     Private Shared Function GetAnalysisDimensionTitle(
-        dimension As VelratoAccountCardsAnalysisDimension) As String
+        dimension As SilaAccountCardsAnalysisDimension) As String
 
         Select Case dimension
-            Case VelratoAccountCardsAnalysisDimension.AccountType
+            Case SilaAccountCardsAnalysisDimension.AccountType
                 Return "تصنيف الحسابات حسب نوع الحساب"
-            Case VelratoAccountCardsAnalysisDimension.AccountGroup
+            Case SilaAccountCardsAnalysisDimension.AccountGroup
                 Return "تصنيف الحسابات حسب المجموعة"
             Case Else
                 Return "تصنيف الحسابات حسب نشاط الأعمال"
@@ -54,12 +54,12 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
     End Function
 
     Private Shared Function AccountCardsChartArgumentCaption(
-        dimension As VelratoAccountCardsAnalysisDimension) As String
+        dimension As SilaAccountCardsAnalysisDimension) As String
 
         Select Case dimension
-            Case VelratoAccountCardsAnalysisDimension.AccountType
+            Case SilaAccountCardsAnalysisDimension.AccountType
                 Return "نوع الحساب"
-            Case VelratoAccountCardsAnalysisDimension.AccountGroup
+            Case SilaAccountCardsAnalysisDimension.AccountGroup
                 Return "مجموعة الحساب"
             Case Else
                 Return "تصنيف نشاط الأعمال"
@@ -72,7 +72,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
     ''' non-deleted child edge under these edges.
     ''' </summary>
     Private Shared Function CardEdgesCte(
-        capabilities As VelratoAccountCardsSchemaCapabilities) As String
+        capabilities As SilaAccountCardsSchemaCapabilities) As String
 
         Dim source As String =
             If(capabilities IsNot Nothing AndAlso capabilities.HasCardMembership,
@@ -86,7 +86,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
     ''' يضع الحساب في أول مجموعة تظهر في TblTreeStatic.
     ''' </summary>
     Private Shared Function BuildBusinessClassificationCte(
-        capabilities As VelratoAccountCardsSchemaCapabilities) As String
+        capabilities As SilaAccountCardsSchemaCapabilities) As String
 
         ' roots and labels are parallel arrays. Position plus one becomes BusinessOrder. When an
         ' account falls under several roots, the lowest order wins through TOP(1) ORDER BY
@@ -162,7 +162,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
         stageName As String,
         sql As String,
         context As VelratoWorkspaceModuleDashboardContext,
-        schemaCapabilities As VelratoAccountCardsSchemaCapabilities,
+        schemaCapabilities As SilaAccountCardsSchemaCapabilities,
         userMessage As String,
         cancellationToken As CancellationToken) As Task(Of AccountCardsSectionResult)
 
@@ -237,7 +237,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
     Friend Shared Function TryGetBalanceCell(
         row As DataRow,
         ByRef value As Object,
-        ByRef lines As IReadOnlyList(Of VelratoScopedAccountCurrencyLine)) _
+        ByRef lines As IReadOnlyList(Of SilaScopedAccountCurrencyLine)) _
         As Boolean
 
         If row Is Nothing OrElse
@@ -248,7 +248,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
 
         Dim proof = TryCast(
             row.Table.ExtendedProperties(BalanceProofKey),
-            VelratoAccountRegisterBalances)
+            SilaAccountRegisterBalances)
         ' A balance is shown only while the proof stored on this table still matches the current
         ' cost centre and is still locally current. Otherwise the cell reports no value, so a
         ' stale or foreign balance is never painted.
@@ -263,7 +263,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
         If Not proof.Values.TryGetValue(recordId, value) Then Return False
         Dim lockedLines = TryCast(
             row.Table.ExtendedProperties(BalanceLinesKey),
-            Dictionary(Of Long, IReadOnlyList(Of VelratoScopedAccountCurrencyLine)))
+            Dictionary(Of Long, IReadOnlyList(Of SilaScopedAccountCurrencyLine)))
         If lockedLines IsNot Nothing Then lockedLines.TryGetValue(recordId, lines)
         Return True
     End Function
@@ -271,7 +271,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
     Public Overrides Async Function LoadAsync(
         context As VelratoWorkspaceModuleDashboardContext,
         cancellationToken As CancellationToken _
-    ) As Task(Of VelratoWorkspaceModuleDashboardSnapshot)
+    ) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
 
         Dim schemaCapabilities = Await VelratoAccountCardsSchemaCapabilitiesCache.GetAsync(
             cancellationToken)
@@ -322,7 +322,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
 
         ' Business categories keep their root order. The other dimensions sort by count, largest
         ' first, then by label.
-        If analysisDimension = VelratoAccountCardsAnalysisDimension.BusinessClassification Then
+        If analysisDimension = SilaAccountCardsAnalysisDimension.BusinessClassification Then
             chartSql = businessClassificationCte &
         " SELECT " & analysisExpression &
         " AS Argument,COUNT(1) AS MetricValue" &
@@ -381,7 +381,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
         ' m is Nothing when the metrics query failed or returned no row. Metrics are added only on
         ' success.
         Dim m As DataRow = If(metricsTable.Rows.Count = 0, Nothing, metricsTable.Rows(0))
-        Dim snapshot As New VelratoWorkspaceModuleDashboardSnapshot With {
+        Dim snapshot As New SilaWorkspaceModuleDashboardSnapshot With {
             .AccentColor = Color.FromArgb(57, 102, 173),
             .MetricsErrorMessage = metricsResult.ErrorMessage,
             .ChartRows = chartResult.Table,
@@ -470,7 +470,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
         context As VelratoWorkspaceModuleDashboardContext,
         cancellationToken As CancellationToken) _
         As Task(Of VelratoWorkspaceMovementPage) _
-        Implements IVelratoWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
+        Implements ISilaWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
 
         ' These values are captured before any await so they can be compared once the queries
         ' finish.
@@ -628,7 +628,7 @@ Public NotInheritable Class VelratoAccountCardsWorkspaceDashboardProvider
             End If
             If multiCurrency Then
                 Dim lockedLines As New Dictionary(Of Long,
-                    IReadOnlyList(Of VelratoScopedAccountCurrencyLine))
+                    IReadOnlyList(Of SilaScopedAccountCurrencyLine))
                 For Each entry In proof.CurrencyLines
                     lockedLines.Add(entry.Key,
                         VelratoAccountBalanceCellPainter.VisualLines(

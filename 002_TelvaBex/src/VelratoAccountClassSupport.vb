@@ -12,7 +12,7 @@ Public NotInheritable Class VelratoAccountClassSuggestionRow
     Public Property StoredClass As String = ""
     Public Property StoredManual As Boolean
     Public Property SuggestedClass As String = ""
-    Public Property Source As VelratoAccountClassSource
+    Public Property Source As SilaAccountClassSource
     ''' <summary>
     ''' Computed on every read rather than stored, so the caption always follows the current
     ''' SuggestedClass.

@@ -205,17 +205,17 @@ Public NotInheritable Class VelratoAccountClassifier
     End Function
 
     ''' <summary>Arabic caption for the source of a suggestion.</summary>
-    Public Shared Function SourceCaption(ByVal source As VelratoAccountClassSource) As String
+    Public Shared Function SourceCaption(ByVal source As SilaAccountClassSource) As String
         Select Case source
-            Case VelratoAccountClassSource.Manual : Return "يدوي"
-            Case VelratoAccountClassSource.StaticRoot : Return "الحسابات الرئيسية"
-            Case VelratoAccountClassSource.SheetRoot : Return "حسابات الدفاتر"
-            Case VelratoAccountClassSource.FinancialMap : Return "تصنيف القوائم المالية"
-            Case VelratoAccountClassSource.SubLedger : Return "الأستاذ المساعد"
-            Case VelratoAccountClassSource.ChartNumber : Return "موقع الحساب في الدليل"
-            Case VelratoAccountClassSource.Ancestor : Return "من الحساب الأب"
-            Case VelratoAccountClassSource.Keyword : Return "اسم الحساب"
-            Case VelratoAccountClassSource.TreeType : Return "نوع الحساب"
+            Case SilaAccountClassSource.Manual : Return "يدوي"
+            Case SilaAccountClassSource.StaticRoot : Return "الحسابات الرئيسية"
+            Case SilaAccountClassSource.SheetRoot : Return "حسابات الدفاتر"
+            Case SilaAccountClassSource.FinancialMap : Return "تصنيف القوائم المالية"
+            Case SilaAccountClassSource.SubLedger : Return "الأستاذ المساعد"
+            Case SilaAccountClassSource.ChartNumber : Return "موقع الحساب في الدليل"
+            Case SilaAccountClassSource.Ancestor : Return "من الحساب الأب"
+            Case SilaAccountClassSource.Keyword : Return "اسم الحساب"
+            Case SilaAccountClassSource.TreeType : Return "نوع الحساب"
             ' None and any value not listed here get the "no classification" caption.
             Case Else : Return "بلا تصنيف"
         End Select
@@ -382,9 +382,9 @@ Public NotInheritable Class VelratoAccountClassifier
     ''' Parent accounts are resolved before their children so ancestor
     ''' context is always available.
     ''' </summary>
-    Public Shared Function Classify(ByVal request As VelratoAccountClassRequest) _
-                                    As Dictionary(Of Long, VelratoAccountClassSuggestion)
-        Dim suggestions As New Dictionary(Of Long, VelratoAccountClassSuggestion)()
+    Public Shared Function Classify(ByVal request As SilaAccountClassRequest) _
+                                    As Dictionary(Of Long, SilaAccountClassSuggestion)
+        Dim suggestions As New Dictionary(Of Long, SilaAccountClassSuggestion)()
         ' Missing input yields an empty dictionary, never Nothing.
         If request Is Nothing OrElse request.Accounts Is Nothing Then
             Return suggestions
@@ -392,14 +392,14 @@ Public NotInheritable Class VelratoAccountClassifier
 
         ' Ids of zero or less are dropped, and for a repeated TreeID only the first account is
         ' kept.
-        Dim accounts As New Dictionary(Of Long, VelratoAccountClassInput)()
+        Dim accounts As New Dictionary(Of Long, SilaAccountClassInput)()
         For Each account In request.Accounts
             If account IsNot Nothing AndAlso account.TreeID > 0 AndAlso
                Not accounts.ContainsKey(account.TreeID) Then
                 accounts.Add(account.TreeID, account)
             End If
         Next
-        Dim anchors As New Dictionary(Of Long, VelratoAccountClassAnchor)()
+        Dim anchors As New Dictionary(Of Long, SilaAccountClassAnchor)()
         If request.Anchors IsNot Nothing Then
             For Each anchor In request.Anchors
                 ' Anchors with an unknown code are dropped, and the first anchor for each TreeID
@@ -440,25 +440,25 @@ Public NotInheritable Class VelratoAccountClassifier
         Return suggestions
     End Function
 
-    Private Shared Function ClassifyOne(ByVal account As VelratoAccountClassInput,
-                                        ByVal accounts As Dictionary(Of Long, VelratoAccountClassInput),
-                                        ByVal anchors As Dictionary(Of Long, VelratoAccountClassAnchor),
+    Private Shared Function ClassifyOne(ByVal account As SilaAccountClassInput,
+                                        ByVal accounts As Dictionary(Of Long, SilaAccountClassInput),
+                                        ByVal anchors As Dictionary(Of Long, SilaAccountClassAnchor),
                                         ByVal rootSides As Dictionary(Of String, String),
-                                        ByVal done As Dictionary(Of Long, VelratoAccountClassSuggestion),
-                                        ByVal chartMode As Integer) As VelratoAccountClassSuggestion
+                                        ByVal done As Dictionary(Of Long, SilaAccountClassSuggestion),
+                                        ByVal chartMode As Integer) As SilaAccountClassSuggestion
         ' A manual flag with an unknown stored class is ignored and classification continues.
         If account.StoredManual AndAlso IsKnown(account.StoredClass) Then
             Return Suggest(account, Normalize(account.StoredClass),
-                           VelratoAccountClassSource.Manual)
+                           SilaAccountClassSource.Manual)
         End If
 
-        Dim anchor As VelratoAccountClassAnchor = Nothing
+        Dim anchor As SilaAccountClassAnchor = Nothing
         If anchors.TryGetValue(account.TreeID, anchor) Then
             ' The anchor supplies its own source, such as a static root or sheet root.
             Return Suggest(account, Normalize(anchor.Code), anchor.Source)
         End If
 
-        Dim parent As VelratoAccountClassInput = Nothing
+        Dim parent As SilaAccountClassInput = Nothing
         Dim hasParent As Boolean = account.TreeParentID > 0 AndAlso
                                    accounts.TryGetValue(account.TreeParentID, parent)
 
@@ -471,7 +471,7 @@ Public NotInheritable Class VelratoAccountClassifier
                 If(hasParent, parent, Nothing), rootSides)
             If numberCode.Length > 0 Then
                 Return Suggest(account, numberCode,
-                               VelratoAccountClassSource.ChartNumber)
+                               SilaAccountClassSource.ChartNumber)
             End If
         End If
 
@@ -480,7 +480,7 @@ Public NotInheritable Class VelratoAccountClassifier
         ' carries a keyword of a different class on the same
         ' balance-sheet/P&L side — a child is more specific than its
         ' container.
-        Dim parentDone As VelratoAccountClassSuggestion = Nothing
+        Dim parentDone As SilaAccountClassSuggestion = Nothing
         ' A parent that ended unclassified passes nothing down; the child falls through to its own
         ' name and tree type.
         If hasParent AndAlso done.TryGetValue(parent.TreeID, parentDone) AndAlso
@@ -495,43 +495,43 @@ Public NotInheritable Class VelratoAccountClassifier
                    childKeyword <> parentCode AndAlso
                    SameSide(childKeyword, parentCode) Then
                     Return Suggest(account, childKeyword,
-                                   VelratoAccountClassSource.Keyword)
+                                   SilaAccountClassSource.Keyword)
                 End If
             End If
             Return Suggest(account, parentCode,
-                           VelratoAccountClassSource.Ancestor)
+                           SilaAccountClassSource.Ancestor)
         End If
 
         Dim nameCode As String = KeywordCode(account.TreeName)
         If nameCode.Length > 0 Then
-            Return Suggest(account, nameCode, VelratoAccountClassSource.Keyword)
+            Return Suggest(account, nameCode, SilaAccountClassSource.Keyword)
         End If
 
         Dim typeCode As String = TreeTypeCode(account.TreeType, account.IsMa, account.IsDa)
         If typeCode.Length > 0 Then
-            Return Suggest(account, typeCode, VelratoAccountClassSource.TreeType)
+            Return Suggest(account, typeCode, SilaAccountClassSource.TreeType)
         End If
 
-        Return Suggest(account, "", VelratoAccountClassSource.None)
+        Return Suggest(account, "", SilaAccountClassSource.None)
     End Function
 
-    Private Shared Function Suggest(ByVal account As VelratoAccountClassInput,
+    Private Shared Function Suggest(ByVal account As SilaAccountClassInput,
                                     ByVal code As String,
-                                    ByVal source As VelratoAccountClassSource) _
-                                    As VelratoAccountClassSuggestion
+                                    ByVal source As SilaAccountClassSource) _
+                                    As SilaAccountClassSuggestion
         ' An empty or null code always carries source None, whatever source the caller passed.
-        Return New VelratoAccountClassSuggestion With {
+        Return New SilaAccountClassSuggestion With {
             .TreeID = account.TreeID,
             .Code = If(code, ""),
-            .Source = If(String.IsNullOrEmpty(code), VelratoAccountClassSource.None, source)}
+            .Source = If(String.IsNullOrEmpty(code), SilaAccountClassSource.None, source)}
     End Function
 
-    Private Shared Function OrderByDepth(ByVal accounts As Dictionary(Of Long, VelratoAccountClassInput)) _
-                                         As IEnumerable(Of VelratoAccountClassInput)
+    Private Shared Function OrderByDepth(ByVal accounts As Dictionary(Of Long, SilaAccountClassInput)) _
+                                         As IEnumerable(Of SilaAccountClassInput)
         Dim depths As New Dictionary(Of Long, Integer)()
         For Each account In accounts.Values
             Dim depth As Integer = 0
-            Dim current As VelratoAccountClassInput = account
+            Dim current As SilaAccountClassInput = account
             Dim walked As New HashSet(Of Long)()
             ' walked = depth guard against cyclic data only
             While current.TreeParentID > 0 AndAlso accounts.ContainsKey(current.TreeParentID) AndAlso
@@ -553,8 +553,8 @@ Public NotInheritable Class VelratoAccountClassifier
     ''' abandoned when the containing root's side differs from the
     ''' side the rule pins.
     ''' </summary>
-    Private Shared Function StructuralNumberCode(ByVal account As VelratoAccountClassInput,
-                                                 ByVal parent As VelratoAccountClassInput,
+    Private Shared Function StructuralNumberCode(ByVal account As SilaAccountClassInput,
+                                                 ByVal parent As SilaAccountClassInput,
                                                  ByVal rootSides As Dictionary(Of String, String)) _
                                                  As String
         Dim number As String = (If(account.TreeNum, "")).Trim()

@@ -47,7 +47,7 @@ Friend Class VelratoAccountEditorForm
     Private _loadedValues As Dictionary(Of String, Object)
     Private _defaultCostCenterId As Long
     Private _settlementAccount As Boolean
-    Private _analyticControls As List(Of VelratoSubLedgerControl) = New List(Of VelratoSubLedgerControl)
+    Private _analyticControls As List(Of SilaSubLedgerControl) = New List(Of SilaSubLedgerControl)
     Private ReadOnly _fields As New List(Of Control)
     Friend Property CardPermission As String = ""
     Friend Property ForceEmployeeTab As Boolean
@@ -1060,7 +1060,7 @@ Friend Class VelratoAccountEditorForm
             If hiddenNodes IsNot Nothing AndAlso hiddenNodes.Contains(treeID) Then
                 data.Rows.RemoveAt(index)
             Else
-                Dim control As VelratoSubLedgerControl =
+                Dim control As SilaSubLedgerControl =
                     _analyticControls.FirstOrDefault(Function(candidate) candidate.TreeID = treeID)
                 If control IsNot Nothing Then
                     Dim partyCount As Integer

@@ -3,7 +3,7 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
     Private Sub New()
     End Sub
 
-    Public Shared Function Export(statementRows As DataTable, plan As VelratoQueryPlan, Optional logContext As VelratoAiLogContext = Nothing) As VelratoPdfExportResult
+    Public Shared Function Export(statementRows As DataTable, plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As SilaPdfExportResult
         If statementRows Is Nothing OrElse statementRows.Rows.Count = 0 Then Return Nothing
 
         Try
@@ -22,9 +22,9 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
         End Try
     End Function
 
-    Private Shared Function BuildReport(statementRows As DataTable, itemDetails As Dictionary(Of String, List(Of DataRow)), plan As VelratoQueryPlan, logContext As VelratoAiLogContext) As VelratoGenericTableReport
+    Private Shared Function BuildReport(statementRows As DataTable, itemDetails As Dictionary(Of String, List(Of DataRow)), plan As SilaQueryPlan, logContext As SilaAiLogContext) As SilaGenericTableReport
         Dim title = BuildTitle(plan)
-        Dim report As New VelratoGenericTableReport With {
+        Dim report As New SilaGenericTableReport With {
             .Title = title,
             .Caption = VelratoResultFormatter.BuildTelegramReportCaption(plan, title),
             .FileName = "account_statement_with_items.pdf",
@@ -51,7 +51,7 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
 
             counter += 1
 
-            Dim reportRow As New VelratoGenericTableRow()
+            Dim reportRow As New SilaGenericTableRow()
             reportRow.Cells.Add(VelratoResultFormatter.FormatIdentifierValue(counter))
             reportRow.Cells.Add(FormatValue(plan, "DocumentDateValue", ReadByCandidatesOrOrdinal(row, 0, "DocumentDate", "DocumentDateValue")))
             reportRow.Cells.Add(FormatValue(plan, "DocumentNoValue", ReadByCandidatesOrOrdinal(row, 1, "DocumentNo", "DocumentNoValue")))
@@ -78,8 +78,8 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
         Return report
     End Function
 
-    Private Shared Function BuildItemDetailHeaderRow() As VelratoGenericTableRow
-        Dim row As New VelratoGenericTableRow With {
+    Private Shared Function BuildItemDetailHeaderRow() As SilaGenericTableRow
+        Dim row As New SilaGenericTableRow With {
             .RowKind = "item_header"
         }
         row.Cells.Add("")
@@ -95,8 +95,8 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
         Return row
     End Function
 
-    Private Shared Function BuildItemDetailReportRow(detailRow As DataRow, plan As VelratoQueryPlan) As VelratoGenericTableRow
-        Dim row As New VelratoGenericTableRow With {
+    Private Shared Function BuildItemDetailReportRow(detailRow As DataRow, plan As SilaQueryPlan) As SilaGenericTableRow
+        Dim row As New SilaGenericTableRow With {
             .RowKind = "item_detail"
         }
         row.Cells.Add("")
@@ -112,7 +112,7 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
         Return row
     End Function
 
-    Private Shared Function LoadInvoiceItemDetails(statementRows As DataTable, plan As VelratoQueryPlan, logContext As VelratoAiLogContext) As Dictionary(Of String, List(Of DataRow))
+    Private Shared Function LoadInvoiceItemDetails(statementRows As DataTable, plan As SilaQueryPlan, logContext As SilaAiLogContext) As Dictionary(Of String, List(Of DataRow))
         Dim invoiceKeys = CollectInvoiceKeys(statementRows)
         Dim result As New Dictionary(Of String, List(Of DataRow))(StringComparer.OrdinalIgnoreCase)
         If invoiceKeys.Count = 0 Then Return result
@@ -227,7 +227,7 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
                documentId.ToString(Globalization.CultureInfo.InvariantCulture)
     End Function
 
-    Private Shared Function HasExplicitCurrencyFilter(plan As VelratoQueryPlan) As Boolean
+    Private Shared Function HasExplicitCurrencyFilter(plan As SilaQueryPlan) As Boolean
         If plan Is Nothing OrElse plan.Filters Is Nothing Then Return False
         For Each filter In plan.Filters
             If filter Is Nothing Then Continue For
@@ -240,7 +240,7 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
         Return False
     End Function
 
-    Private Shared Function BuildTitle(plan As VelratoQueryPlan) As String
+    Private Shared Function BuildTitle(plan As SilaQueryPlan) As String
         Dim accountName As String = ""
         If plan IsNot Nothing AndAlso plan.Entities IsNot Nothing AndAlso plan.Entities.Account IsNot Nothing Then
             accountName = FirstNonEmpty(plan.Entities.Account.Name, plan.Entities.Account.Text, plan.Entities.Account.Code)
@@ -253,7 +253,7 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
         Return title
     End Function
 
-    Private Shared Sub AddColumn(report As VelratoGenericTableReport, fieldName As String, caption As String, alignment As String, width As Integer)
+    Private Shared Sub AddColumn(report As SilaGenericTableReport, fieldName As String, caption As String, alignment As String, width As Integer)
         report.Columns.Add(New VelratoGenericTableColumn With {
             .FieldName = fieldName,
             .Caption = caption,
@@ -262,7 +262,7 @@ Public NotInheritable Class VelratoAccountStatementWithItemsPdfExporter
         })
     End Sub
 
-    Private Shared Function FormatValue(plan As VelratoQueryPlan, columnName As String, value As Object) As String
+    Private Shared Function FormatValue(plan As SilaQueryPlan, columnName As String, value As Object) As String
         Return VelratoResultFormatter.FormatCellValue(plan, columnName, value)
     End Function
 

@@ -26,8 +26,8 @@ Friend Class VelratoAccountingAdvisorProposal
     Public Property TemplateTitle As String = ""
     Public Property AdviceText As String = ""
     Public Property AdviceOnly As Boolean
-    Public Property Draft As New VelratoJournalEntryDraft()
-    Public Property DirectResult As VelratoProcessResult = Nothing
+    Public Property Draft As New SilaJournalEntryDraft()
+    Public Property DirectResult As SilaProcessResult = Nothing
 End Class
 
 Friend Class VelratoAiJournalLineProposal

@@ -22,16 +22,16 @@ Public NotInheritable Class VelratoActivationReplacementIntent
 End Class
 ''' <summary>Writes and recovers the grouped pending replacement fact.</summary>
 Friend NotInheritable Class VelratoActivationReplacementJournal
-    Private ReadOnly _paths As VelratoGroupedPaths, _store As VelratoActivationDurableFileStore
+    Private ReadOnly _paths As VelratoGroupedPaths, _store As SilaActivationDurableFileStore
     Friend ReadOnly FilePath As String
     Friend Sub New(paths As VelratoGroupedPaths, selectionKey As String)
         If paths Is Nothing OrElse String.IsNullOrWhiteSpace(selectionKey) Then Throw New ArgumentException("Replacement selection required.")
         ' The file sits beside ApplicationDirectory, named after it plus "." plus the hash plus
         ' ".replace". FindPendingForBusiness depends on this layout.
-        _paths = paths : FilePath = paths.ApplicationDirectory & "." & VelratoGroupedPaths.Hash(selectionKey) & ".replace" : _store = New VelratoActivationDurableFileStore(FilePath, Nothing)
+        _paths = paths : FilePath = paths.ApplicationDirectory & "." & VelratoGroupedPaths.Hash(selectionKey) & ".replace" : _store = New SilaActivationDurableFileStore(FilePath, Nothing)
     End Sub
     Private Sub New(paths As VelratoGroupedPaths, exactPath As String, validated As Boolean)
-        _paths = paths : FilePath = exactPath : _store = New VelratoActivationDurableFileStore(FilePath, Nothing)
+        _paths = paths : FilePath = exactPath : _store = New SilaActivationDurableFileStore(FilePath, Nothing)
     End Sub
     Friend Shared Function FindPendingForBusiness(paths As VelratoGroupedPaths, business As Guid) As VelratoActivationReplacementJournal
         If business = Guid.Empty OrElse Not Directory.Exists(Path.GetDirectoryName(paths.ApplicationDirectory)) Then Return Nothing

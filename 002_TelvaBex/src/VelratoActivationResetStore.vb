@@ -101,7 +101,7 @@ Public NotInheritable Class VelratoActivationResetStore
         Dim [protected] As Byte() = ProtectedData.Protect(Encoding.UTF8.GetBytes(witness), _entropy, DataProtectionScope.LocalMachine)
         Dim witnessFile As String = _files(0) & ".reset-replaced"
         EnsureSafePath(witnessFile)
-        Dim witnessStore As New VelratoActivationDurableFileStore(witnessFile, Nothing)
+        Dim witnessStore As New SilaActivationDurableFileStore(witnessFile, Nothing)
         witnessStore.SaveAndVerify([protected])
         ' The saved file is read back and compared, so the pending entry is dropped only after the
         ' witness round-trips through decryption.

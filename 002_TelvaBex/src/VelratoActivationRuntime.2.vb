@@ -181,7 +181,7 @@ Partial Public Module VelratoActivationRuntime
             End If
 
             Dim request = _groupedWork.Context.CreateRequest(
-                VelratoGroupedOperation.DeviceLease, Nothing, Nothing, 0L)
+                SilaGroupedOperation.DeviceLease, Nothing, Nothing, 0L)
             Return VelratoGroupedPolicy.IsDeviceLeaseUsable(
                 response, request, result.TrustedNowUtc, New List(Of VelratoGroupedResponse))
         Catch ex As Exception
@@ -293,13 +293,13 @@ Partial Public Module VelratoActivationRuntime
         End Select
     End Function
 
-    Private Function StaleGroupedRefresh() As VelratoLicenseRefreshResult
-        Return VelratoLicenseRefreshResult.FromStatus(
+    Private Function StaleGroupedRefresh() As SilaLicenseRefreshResult
+        Return SilaLicenseRefreshResult.FromStatus(
             VelratoLicenseRefreshStatus.Inconclusive,
             "STALE_CONTEXT", False, Nothing)
     End Function
 
-    Private Function InitializeCloudEntitlement() As VelratoLocalLicenseInitializationResult
+    Private Function InitializeCloudEntitlement() As SilaLocalLicenseInitializationResult
         ' Memory is cleared first, so a denied entitlement leaves no earlier activation behind.
         ClearLocalActivationMemory()
         Dim selected = VelratoCloudRuntime.SelectedCloudCompany
@@ -329,7 +329,7 @@ Partial Public Module VelratoActivationRuntime
             ' Subscriptions are warned 7 days before expiry. Every other kind is warned 3 days
             ' before.
             LicenseExpiryWarningDays = If(ModernLicenseKind = "Subscription", 7, 3)
-            _localDeviceBindingStatus = VelratoDeviceBindingStatus.Matched
+            _localDeviceBindingStatus = SilaDeviceBindingStatus.Matched
             _isLocalLicenseInitialized = True
             licFlag = True
             activeflg = True
@@ -338,7 +338,7 @@ Partial Public Module VelratoActivationRuntime
 
         ' Work is captured after the fields are set, so it reflects the new entitlement state. On
         ' denial, it reflects the cleared state.
-        Dim result As New VelratoLocalLicenseInitializationResult With {
+        Dim result As New SilaLocalLicenseInitializationResult With {
             .LicenseWork = CaptureLicenseWork(),
             .Status = If(allowed, VelratoLocalLicenseInitializationStatus.Activated, VelratoLocalLicenseInitializationStatus.Denied),
             .Message = If(allowed, VelratoCloudRuntime.TrialCaption(Nothing), "")}

@@ -4,7 +4,7 @@ Imports Microsoft.Win32
 
 Partial Public Module VelratoActivationRuntime
 
-    Private Sub DescribeCloudDenial(company As VelratoCloudCompany, result As VelratoLocalLicenseInitializationResult)
+    Private Sub DescribeCloudDenial(company As SilaCloudCompany, result As SilaLocalLicenseInitializationResult)
         Dim denial = VelratoCloudRuntime.LastRefreshFailure
         Dim trustedUtc = VelratoCloudRuntime.TrustedCloudUtc
         result.Caption = "حالة الشركة"
@@ -40,11 +40,11 @@ Partial Public Module VelratoActivationRuntime
         ' fields untouched, and only LastRefreshResult becomes Inconclusive. Without this early
         ' return, a network drop would clear a working grouped license below.
         If Not result.Allowed AndAlso IsTransientEvaluationStatus(result.Status) AndAlso IsPublishedGroupedLeaseUsable(work) Then
-            LastRefreshResult = New VelratoLicenseRefreshResult() With {
+            LastRefreshResult = New SilaLicenseRefreshResult() With {
                 .Status = VelratoLicenseRefreshStatus.Inconclusive,
                 .Message = GroupedMessage(result),
                 .ResultCode = result.Status,
-                .AuthorityKind = VelratoLicenseAuthorityKind.Inconclusive,
+                .AuthorityKind = SilaLicenseAuthorityKind.Inconclusive,
                 .LicenseWork = work
             }
             Return
@@ -78,7 +78,7 @@ Partial Public Module VelratoActivationRuntime
             LicenseExpiryWarningDays = 7
             LicenseOfflineWarningDays = terms.OfflineWarningDays
             LicenseOfflineBlockDays = terms.OfflineBlockDays
-            _localDeviceBindingStatus = VelratoDeviceBindingStatus.Matched
+            _localDeviceBindingStatus = SilaDeviceBindingStatus.Matched
             _isLocalLicenseInitialized = True
             licFlag = True
             activeflg = True
@@ -90,11 +90,11 @@ Partial Public Module VelratoActivationRuntime
         Dim denied = Not result.Allowed AndAlso
                      (result.Status.StartsWith("DENIED_", StringComparison.Ordinal) OrElse
                       result.Status = "SERVER_BINDING_MISSING")
-        LastRefreshResult = New VelratoLicenseRefreshResult() With {
+        LastRefreshResult = New SilaLicenseRefreshResult() With {
             .Status = If(result.Allowed, VelratoLicenseRefreshStatus.Healthy, If(denied, VelratoLicenseRefreshStatus.Denied, VelratoLicenseRefreshStatus.Error)),
             .Message = GroupedMessage(result),
             .ResultCode = result.Status,
-            .AuthorityKind = If(result.Allowed, VelratoLicenseAuthorityKind.Cloud, If(denied, VelratoLicenseAuthorityKind.ServerDenied, VelratoLicenseAuthorityKind.Inconclusive)),
+            .AuthorityKind = If(result.Allowed, SilaLicenseAuthorityKind.Cloud, If(denied, SilaLicenseAuthorityKind.ServerDenied, SilaLicenseAuthorityKind.Inconclusive)),
             .LicenseWork = work
         }
     End Sub
@@ -217,16 +217,16 @@ Partial Public Module VelratoActivationRuntime
             Return False
         End Try
     End Function
-    Public Function RepairThisDevice(work As VelratoLicenseWork) As VelratoLicenseRefreshResult
+    Public Function RepairThisDevice(work As VelratoLicenseWork) As SilaLicenseRefreshResult
         ' A remembered identity cannot be repaired offline, so the method returns before any work
         ' or file access.
         If LicenseSession.UsingRememberedIdentity Then
-            Return VelratoLicenseRefreshResult.FromStatus(
+            Return SilaLicenseRefreshResult.FromStatus(
                 VelratoLicenseRefreshStatus.Inconclusive,
                 "التفعيل يحتاج الاتصال بالشركة. انتظر عودة الاتصال.", False, Nothing)
         End If
         If work Is Nothing OrElse work.Route = VelratoLicenseRoute.None OrElse work.Route = VelratoLicenseRoute.Unknown Then
-            Return VelratoLicenseRefreshResult.FromStatus(
+            Return SilaLicenseRefreshResult.FromStatus(
                 VelratoLicenseRefreshStatus.Inconclusive,
                 "اختر الشركة ثم اضغط «أصلح هذا الجهاز».", False, Nothing)
         End If
@@ -235,7 +235,7 @@ Partial Public Module VelratoActivationRuntime
         ' moment the repair began.
         Dim repairStartedUtc = DateTime.UtcNow
         If VelratoDeviceIdentity.Current() Is Nothing Then
-            Dim identityError = VelratoLicenseRefreshResult.FromStatus(
+            Dim identityError = SilaLicenseRefreshResult.FromStatus(
                 VelratoLicenseRefreshStatus.Error,
                 "تعذر حفظ هوية الجهاز. انسخ تقرير الدعم وأرسله إلى alronor.", False, Nothing)
             identityError.LicenseWork = work
@@ -244,7 +244,7 @@ Partial Public Module VelratoActivationRuntime
         ' The legacy route repairs locally. Every other route performs a manual online refresh.
         Dim result = If(work.Route = VelratoLicenseRoute.Legacy,
                         RepairStandaloneIdentity(work),
-                        TryRefreshLicenseOnline(VelratoLicenseRefreshMode.Manual, 8, work))
+                        TryRefreshLicenseOnline(SilaLicenseRefreshMode.Manual, 8, work))
         ' The work is checked again under the gate because the refresh ran outside it and the
         ' selected company may have changed meanwhile. A stale result is never returned as if it
         ' were current.
@@ -256,7 +256,7 @@ Partial Public Module VelratoActivationRuntime
             ' Cloud. For the grouped route, the stored grouped result must also be
             ' server-confirmed.
             If (result.Status = VelratoLicenseRefreshStatus.Healthy OrElse result.Status = VelratoLicenseRefreshStatus.Unchanged) AndAlso
-               result.AuthorityKind = VelratoLicenseAuthorityKind.Cloud AndAlso
+               result.AuthorityKind = SilaLicenseAuthorityKind.Cloud AndAlso
                (work.Route <> VelratoLicenseRoute.Grouped OrElse (_groupedResult IsNot Nothing AndAlso _groupedResult.ServerConfirmed)) Then
                 Dim selfHealed = SelfHealAfterActivation(repairStartedUtc)
                 result.Message = If(selfHealed,
@@ -268,7 +268,7 @@ Partial Public Module VelratoActivationRuntime
             Return result
         End SyncLock
     End Function
-    Private Function RepairStandaloneIdentity(work As VelratoLicenseWork) As VelratoLicenseRefreshResult
+    Private Function RepairStandaloneIdentity(work As VelratoLicenseWork) As SilaLicenseRefreshResult
         SyncLock LicenseSession.Gate
             ' The work's currency and legacy availability are checked again while holding the
             ' gate, because RepairStandaloneIdentity can be reached after an unlocked check.
@@ -277,7 +277,7 @@ Partial Public Module VelratoActivationRuntime
         End SyncLock
     End Function
 
-    Public ReadOnly Property LocalDeviceBindingStatus As VelratoDeviceBindingStatus
+    Public ReadOnly Property LocalDeviceBindingStatus As SilaDeviceBindingStatus
         Get
             Return _localDeviceBindingStatus
         End Get
@@ -293,7 +293,7 @@ Partial Public Module VelratoActivationRuntime
         End Try
     End Function
 
-    Public Property LastRefreshResult As VelratoLicenseRefreshResult
+    Public Property LastRefreshResult As SilaLicenseRefreshResult
 
     Public ReadOnly Property IsLocalLicenseInitialized As Boolean
         Get
@@ -322,7 +322,7 @@ Partial Public Module VelratoActivationRuntime
             End If
             _lastLocalLicenseLoadFailed = False
             _localMachineProtected = False
-            _localDeviceBindingStatus = VelratoDeviceBindingStatus.VerificationRequired
+            _localDeviceBindingStatus = SilaDeviceBindingStatus.VerificationRequired
             licFlag = False
             Dim currentFingerprint = GetCurrentDeviceFingerprint()
             Dim jsonData As LicenseJsonData = Nothing
@@ -355,7 +355,7 @@ Partial Public Module VelratoActivationRuntime
                 ' The table is emptied first, so rows from an earlier load cannot mix with the
                 ' restored JSON state.
                 CType(DorteNex.StoreDataSet.StoredaTable, DataTable).Rows.Clear()
-                RestoreLocalLicenseFromJson(jsonData, Not forReset AndAlso _localDeviceBindingStatus = VelratoDeviceBindingStatus.Matched AndAlso Not IO.File.Exists(IO.Path.Combine(Application.StartupPath, "UserLic.dll")))
+                RestoreLocalLicenseFromJson(jsonData, Not forReset AndAlso _localDeviceBindingStatus = SilaDeviceBindingStatus.Matched AndAlso Not IO.File.Exists(IO.Path.Combine(Application.StartupPath, "UserLic.dll")))
                 _localLicenseSource = "PROGRAMDATA"
             ElseIf Not IO.File.Exists(IO.Path.Combine(Application.StartupPath, "UserLic.dll")) Then
                 VelratoActivationLog.Note("Standalone", "Load", "NO_FILE", Nothing)
@@ -388,7 +388,7 @@ Partial Public Module VelratoActivationRuntime
             End If
             ' Unmatched or reset loads return True with licFlag False, so callers must check
             ' licFlag or the binding status and not only the return value.
-            If forReset OrElse _localDeviceBindingStatus <> VelratoDeviceBindingStatus.Matched Then
+            If forReset OrElse _localDeviceBindingStatus <> SilaDeviceBindingStatus.Matched Then
                 licFlag = False
                 _isLocalLicenseInitialized = True
                 Return True
@@ -430,7 +430,7 @@ Partial Public Module VelratoActivationRuntime
         End Try
     End Function
 
-    Private Function EnsureLocalLicenseInitializedLegacy(Optional forceReload As Boolean = False) As VelratoLocalLicenseInitializationResult
+    Private Function EnsureLocalLicenseInitializedLegacy(Optional forceReload As Boolean = False) As SilaLocalLicenseInitializationResult
         Return JsonActivationHelper.WithActivationStoreLock(Function() EnsureLocalLicenseInitializedCore(forceReload))
     End Function
 End Module

@@ -10,11 +10,11 @@ Partial Public Module VelratoActivationRuntime
     Private Sub SaveCurrentLicenseSnapshot(confirmedLicFlag As Boolean, moduleText As String, authority As VelratoLicenseAuthorityDecision)
         ' A stop must carry a real server time. DateTime.MinValue counts as missing. The throw
         ' comes before any write, so no stop is ever persisted without that time.
-        If authority.Kind = VelratoLicenseAuthorityKind.AuthoritativeStop AndAlso (Not authority.ConfirmedAtUtc.HasValue OrElse authority.ConfirmedAtUtc.Value = DateTime.MinValue) Then
+        If authority.Kind = SilaLicenseAuthorityKind.AuthoritativeStop AndAlso (Not authority.ConfirmedAtUtc.HasValue OrElse authority.ConfirmedAtUtc.Value = DateTime.MinValue) Then
             Throw New InvalidOperationException("An authoritative stop requires a confirmed server decision time.")
         End If
 
-        Dim decision = If(authority.Kind = VelratoLicenseAuthorityKind.AuthoritativeStop, "AUTHORITATIVE_STOP", "ACTIVE")
+        Dim decision = If(authority.Kind = SilaLicenseAuthorityKind.AuthoritativeStop, "AUTHORITATIVE_STOP", "ACTIVE")
         Dim scope = authority.StopScope.ToString().ToUpperInvariant()
         ' Only non-stop decisions can reach the machine-clock fallback, because a stop without a
         ' time has already thrown.
@@ -55,7 +55,7 @@ Partial Public Module VelratoActivationRuntime
             scope,
             nowUtc,
             False,
-            confirmedLicFlag AndAlso authority.Kind = VelratoLicenseAuthorityKind.Active,
+            confirmedLicFlag AndAlso authority.Kind = SilaLicenseAuthorityKind.Active,
             Nothing,
             False,
             Nothing,
@@ -64,9 +64,9 @@ Partial Public Module VelratoActivationRuntime
 
         ' Only a confirmed Active decision marks the machine as protected and Matched and starts
         ' the server clock. Any other save leaves those fields as they were.
-        If confirmedLicFlag AndAlso authority.Kind = VelratoLicenseAuthorityKind.Active Then
+        If confirmedLicFlag AndAlso authority.Kind = SilaLicenseAuthorityKind.Active Then
             _localMachineProtected = True
-            _localDeviceBindingStatus = VelratoDeviceBindingStatus.Matched
+            _localDeviceBindingStatus = SilaDeviceBindingStatus.Matched
             ' The server clock is anchored at the stored last-server time, which falls back to the
             ' decision time only when no server time was recorded.
             SetVerifiedServerClock(serverUtc)
@@ -82,8 +82,8 @@ Partial Public Module VelratoActivationRuntime
 
         ' Kinds other than stop and active are stored as INCONCLUSIVE.
         _localAuthorityDecision =
-            If(authority.Kind = VelratoLicenseAuthorityKind.AuthoritativeStop, "AUTHORITATIVE_STOP",
-               If(authority.Kind = VelratoLicenseAuthorityKind.Active, "ACTIVE", "INCONCLUSIVE"))
+            If(authority.Kind = SilaLicenseAuthorityKind.AuthoritativeStop, "AUTHORITATIVE_STOP",
+               If(authority.Kind = SilaLicenseAuthorityKind.Active, "ACTIVE", "INCONCLUSIVE"))
         ' A null result code is stored as an empty string.
         _localAuthorityResultCode = (If(authority.ResultCode, String.Empty)).Trim().ToUpperInvariant()
         _localAuthorityStopScope = authority.StopScope.ToString().ToUpperInvariant()
@@ -130,7 +130,7 @@ Partial Public Module VelratoActivationRuntime
     Private Sub RecordLicenseClockCheckpointLegacy()
         If Not String.Equals(GlobalVariables.ActivateionType, "Subscription", StringComparison.OrdinalIgnoreCase) Then Return
         ' Checkpoints are recorded only for subscriptions on a device whose binding is Matched.
-        If _localDeviceBindingStatus <> VelratoDeviceBindingStatus.Matched Then Return
+        If _localDeviceBindingStatus <> SilaDeviceBindingStatus.Matched Then Return
 
         JsonActivationHelper.WithActivationStoreLock(Function()
                                                          Dim observedUtc = EffectiveLicenseUtc()
@@ -186,7 +186,7 @@ Partial Public Module VelratoActivationRuntime
         GlobalVariables.licFlag = False
         GlobalVariables.activeflg = False
         _localMachineProtected = False
-        _localDeviceBindingStatus = VelratoDeviceBindingStatus.VerificationRequired
+        _localDeviceBindingStatus = SilaDeviceBindingStatus.VerificationRequired
         ' Clock fields are reset under the same lock their readers use.
         SyncLock LicenseClockLock
             _lastObservedUtc = DateTime.MinValue
@@ -201,7 +201,7 @@ Partial Public Module VelratoActivationRuntime
         _isLocalLicenseInitialized = False
         ResetLocalAuthorityMetadata()
 
-        LastRefreshResult = VelratoLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Unchanged, "", False, Nothing)
+        LastRefreshResult = SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Unchanged, "", False, Nothing)
         GlobalVariables.ResetActivationPermissionCache()
         DorteNex.StoreDataSet.StoredaTable.Rows.Clear()
     End Sub
@@ -258,7 +258,7 @@ Partial Public Module VelratoActivationRuntime
                                                                                     AndAlso VelratoDeviceBindingPolicy.Evaluate(
                                                                                         GlobalVariables.MachineSerial,
                                                                                         localDeviceFingerprint,
-                                                                                        True) = VelratoDeviceBindingStatus.Matched _
+                                                                                        True) = SilaDeviceBindingStatus.Matched _
                                                                                     AndAlso String.Equals(
                                                                                         GlobalVariables.MachineSerial,
                                                                                         localDeviceFingerprint,
@@ -422,7 +422,7 @@ Partial Public Module VelratoActivationRuntime
     ''' Otherwise stored stop metadata is ignored and the licence can be recovered.
     ''' </summary>
     Private Function HasPersistedAuthoritativeStop() As Boolean
-        If Not _localMachineProtected OrElse _localDeviceBindingStatus <> VelratoDeviceBindingStatus.Matched Then
+        If Not _localMachineProtected OrElse _localDeviceBindingStatus <> SilaDeviceBindingStatus.Matched Then
             Return False
         End If
 
@@ -431,7 +431,7 @@ Partial Public Module VelratoActivationRuntime
             _localAuthorityDecision,
             _localAuthorityStopScope,
             _localAuthorityDecisionUtc)
-        If authority.Kind = VelratoLicenseAuthorityKind.AuthoritativeStop Then
+        If authority.Kind = SilaLicenseAuthorityKind.AuthoritativeStop Then
             Return True
         End If
 

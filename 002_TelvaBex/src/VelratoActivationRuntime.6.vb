@@ -233,7 +233,7 @@ Partial Public Module VelratoActivationRuntime
 
     Public Function PrepareActivationReplacement(
         ByVal discovery As VelratoLicenseDiscovery,
-        ByVal business As Guid) As VelratoActivationReplacementPlan
+        ByVal business As Guid) As SilaActivationReplacementPlan
 
         ' Replacement is refused while working from a remembered identity, and a discovery from
         ' stale work throws STALE_CONTEXT.
@@ -245,7 +245,7 @@ Partial Public Module VelratoActivationRuntime
         End If
 
         Dim paths = LicenseSession.ReplacementPaths
-        Dim plan As New VelratoActivationReplacementPlan() With {
+        Dim plan As New SilaActivationReplacementPlan() With {
             .Discovery = discovery,
             .BusinessId = business,
             .Journal = New VelratoActivationReplacementJournal(paths, LicenseSession.ReplacementSelectionKey),
@@ -271,7 +271,7 @@ Partial Public Module VelratoActivationRuntime
             ' Only a standalone outcome where no covered binding already holds this code marks
             ' those businesses as related. In every other case the previous code is dropped, so
             ' preflight is not told to replace it.
-            If discovery.Response.Outcome = VelratoGroupedOutcome.Standalone AndAlso
+            If discovery.Response.Outcome = SilaGroupedOutcome.Standalone AndAlso
                    coveredBindings.All(Function(item) item.Item2 <> currentCode) Then
                 plan.Related.AddRange(coveredBindings.Select(Function(item) item.Item1).Distinct())
             Else
@@ -306,14 +306,14 @@ Partial Public Module VelratoActivationRuntime
     End Function
 
     Public Function ExecuteActivationReplacement(
-        ByVal plan As VelratoActivationReplacementPlan,
-        ByVal ownerName As String) As VelratoActivationReplacementResult
+        ByVal plan As SilaActivationReplacementPlan,
+        ByVal ownerName As String) As SilaActivationReplacementResult
 
         If LicenseSession.UsingRememberedIdentity Then
-            Return New VelratoActivationReplacementResult() With {
+            Return New SilaActivationReplacementResult() With {
                 .Status = "BRANCH_ONLINE_REQUIRED"}
         End If
-        Dim result As New VelratoActivationReplacementResult() With {
+        Dim result As New SilaActivationReplacementResult() With {
             .Status = "REPLACEMENT_NOT_STARTED"}
         ' A missing plan or preflight reports INVALID_RESPONSE. A refused preflight reports its
         ' own result code.
@@ -343,7 +343,7 @@ Partial Public Module VelratoActivationRuntime
                     result.Service = New VelratoActivationReplacementService(
                         GetActivationConnectionString(8))
                     If existing Is Nothing Then
-                        If current.Outcome = VelratoGroupedOutcome.Ungrouped Then
+                        If current.Outcome = SilaGroupedOutcome.Ungrouped Then
                             result = result.Service.ReplaceUngrouped(
                                 plan.Journal.Paths.AppCode,
                                 intent.Code,
@@ -379,7 +379,7 @@ Partial Public Module VelratoActivationRuntime
                             If plan.NeedsConfirmation Then plan.Journal.Write(intent)
                             intent = CompleteStandaloneReplacement(plan, intent, ownerName, result)
                         End If
-                    ElseIf current.Outcome = VelratoGroupedOutcome.Ungrouped AndAlso
+                    ElseIf current.Outcome = SilaGroupedOutcome.Ungrouped AndAlso
                            existing.Code = intent.Code AndAlso
                            existing.BusinessId = intent.BusinessId AndAlso
                            CompleteRelatedReplacement(existing, intent.BusinessId) Then
@@ -409,10 +409,10 @@ Partial Public Module VelratoActivationRuntime
     End Function
 
     Private Function CompleteStandaloneReplacement(
-        ByVal plan As VelratoActivationReplacementPlan,
+        ByVal plan As SilaActivationReplacementPlan,
         ByVal intent As VelratoActivationReplacementIntent,
         ByVal ownerName As String,
-        ByVal result As VelratoActivationReplacementResult) As VelratoActivationReplacementIntent
+        ByVal result As SilaActivationReplacementResult) As VelratoActivationReplacementIntent
 
         Return LicenseSession.WithReplacementTransaction(
             Function()
@@ -527,8 +527,8 @@ Partial Public Module VelratoActivationRuntime
 
             Dim discovery = DiscoverActivation(work, intent.Code, Nothing)
             ' Only standalone and ungrouped outcomes are resumed.
-            If discovery.Response.Outcome <> VelratoGroupedOutcome.Standalone AndAlso
-                   discovery.Response.Outcome <> VelratoGroupedOutcome.Ungrouped Then
+            If discovery.Response.Outcome <> SilaGroupedOutcome.Standalone AndAlso
+                   discovery.Response.Outcome <> SilaGroupedOutcome.Ungrouped Then
                 Return False
             End If
             Dim plan = PrepareActivationReplacement(discovery, intent.BusinessId)

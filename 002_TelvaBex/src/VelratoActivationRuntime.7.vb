@@ -6,7 +6,7 @@ Imports System.Text.Json
 
 Partial Public Module VelratoActivationRuntime
 
-    Public Function ReplacementOutcomeMessage(result As VelratoActivationReplacementResult) As String
+    Public Function ReplacementOutcomeMessage(result As SilaActivationReplacementResult) As String
         ' The online-required status is checked before the null check and before Allowed, so it
         ' takes precedence over every other outcome.
         If result IsNot Nothing AndAlso result.Status = "BRANCH_ONLINE_REQUIRED" Then Return "التفعيل يحتاج الاتصال بالشركة. انتظر عودة الاتصال."
@@ -47,7 +47,7 @@ Partial Public Module VelratoActivationRuntime
     ''' result must not be Nothing. The Failure checks come before ServerAccepted and Status, so a
     ''' local or centre exception decides the code even when a status is present.
     ''' </summary>
-    Public Function ReplacementDiagnosticCode(result As VelratoActivationReplacementResult) As String
+    Public Function ReplacementDiagnosticCode(result As SilaActivationReplacementResult) As String
         If result.Allowed AndAlso result.CleanupPending Then Return "ACTIVATION_CLEANUP_PENDING"
         If TypeOf result.Failure Is UnauthorizedAccessException Then Return "ACTIVATION_LOCAL_WRITE_DENIED"
         If TypeOf result.Failure Is IOException Then Return "ACTIVATION_LOCAL_FILE_BUSY"
@@ -73,7 +73,7 @@ Partial Public Module VelratoActivationRuntime
     ''' <summary>
     ''' result must not be Nothing, because Failure is read before any null check.
     ''' </summary>
-    Public Function ReplacementOutcomeDetails(result As VelratoActivationReplacementResult) As String
+    Public Function ReplacementOutcomeDetails(result As SilaActivationReplacementResult) As String
         Dim solution As String
         If TypeOf result.Failure Is UnauthorizedAccessException Then
             solution = "السبب: منع Windows الكتابة في ملفات التفعيل. الحل: امنح حساب المستخدم صلاحية التعديل على مجلد بيانات تفعيل نوفا، ثم أعد المحاولة بنفس الكود. لا تحذف بيانات الشركة."

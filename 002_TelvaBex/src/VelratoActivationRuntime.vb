@@ -11,7 +11,7 @@ Partial Public Module VelratoActivationRuntime
     ''' The grouped root lives under CommonApplicationData\VelratoLic and is resolved from the
     ''' trimmed application name and this device's fingerprint.
     ''' </summary>
-    Private LicenseSession As New VelratoLicenseSession(
+    Private LicenseSession As New SilaLicenseSession(
         Function()
             Return New VelratoGroupedCoordinator(
                 VelratoGroupedRootResolver.Resolve(
@@ -163,7 +163,7 @@ Partial Public Module VelratoActivationRuntime
         Return LicenseSession.IsCurrent(work)
     End Function
 
-    Public Function IsLicenseInitializationCurrent(result As VelratoLocalLicenseInitializationResult) As Boolean
+    Public Function IsLicenseInitializationCurrent(result As SilaLocalLicenseInitializationResult) As Boolean
         ' A result built for stale work carries the "STALE_CONTEXT" message. That alone is enough
         ' to reject it, even before the work is checked.
         Return result IsNot Nothing AndAlso result.Message <> "STALE_CONTEXT" AndAlso
@@ -215,7 +215,7 @@ Partial Public Module VelratoActivationRuntime
             Return False
         End If
         If discovery Is Nothing OrElse discovery.Response Is Nothing OrElse
-            discovery.Response.Outcome <> VelratoGroupedOutcome.Ungrouped Then
+            discovery.Response.Outcome <> SilaGroupedOutcome.Ungrouped Then
             Return False
         End If
         Dim businessId = LicenseSession.LockedBusinessId()
@@ -370,13 +370,13 @@ Partial Public Module VelratoActivationRuntime
 
     Public Function EnsureLocalLicenseInitialized(Optional forceReload As Boolean = False,
         Optional work As VelratoLicenseWork = Nothing,
-        Optional checkpoint As Boolean = False) As VelratoLocalLicenseInitializationResult
+        Optional checkpoint As Boolean = False) As SilaLocalLicenseInitializationResult
 
         SyncLock LicenseSession.Gate
             ' Work captured for an earlier selection gets a LoadFailed result carrying
             ' "STALE_CONTEXT" rather than being evaluated against the new company.
             If work IsNot Nothing AndAlso Not LicenseSession.IsCurrent(work) Then
-                Return New VelratoLocalLicenseInitializationResult With {
+                Return New SilaLocalLicenseInitializationResult With {
                     .Status = VelratoLocalLicenseInitializationStatus.LoadFailed,
                     .Message = "STALE_CONTEXT",
                     .LicenseWork = work}
@@ -413,7 +413,7 @@ Partial Public Module VelratoActivationRuntime
                 VelratoActivationLog.Note("Grouped", "Initialize", result.Status, Nothing)
                 CaptureActivationDiagnostic(result.Status)
             End If
-            Dim initialization = New VelratoLocalLicenseInitializationResult With {
+            Dim initialization = New SilaLocalLicenseInitializationResult With {
                 .Status = initializationStatus,
                 .Message = GroupedMessage(result),
                 .LicenseWork = CaptureLicenseWork(),
@@ -441,15 +441,15 @@ Partial Public Module VelratoActivationRuntime
         Return VelratoDeviceIdentity.SavedStatePrecedesCloneMark(VelratoDeviceIdentity.CloneDetectedAtUtc, savedUtc)
     End Function
 
-    Public Function TryRefreshLicenseOnline(mode As VelratoLicenseRefreshMode,
+    Public Function TryRefreshLicenseOnline(mode As SilaLicenseRefreshMode,
         Optional serverTimeoutSeconds As Integer = 8,
-        Optional work As VelratoLicenseWork = Nothing) As VelratoLicenseRefreshResult
+        Optional work As VelratoLicenseWork = Nothing) As SilaLicenseRefreshResult
 
         ' Work is fixed first, so every later staleness check compares against the selection the
         ' caller started with.
         work = If(work, CaptureLicenseWork())
         If LicenseSession.UsingRememberedIdentity Then
-            Return New VelratoLicenseRefreshResult With {
+            Return New SilaLicenseRefreshResult With {
                 .LicenseWork = work,
                 .Status = VelratoLicenseRefreshStatus.Inconclusive,
                 .ResultCode = "BRANCH_ONLINE_REQUIRED",
@@ -463,13 +463,13 @@ Partial Public Module VelratoActivationRuntime
                 If Not LicenseSession.IsCurrent(work) Then
                     Return StaleGroupedRefresh()
                 End If
-                Return New VelratoLicenseRefreshResult With {
+                Return New SilaLicenseRefreshResult With {
                     .LicenseWork = work,
                     .Status = If(VelratoCloudRuntime.CloudEntitlementAllowed,
                         VelratoLicenseRefreshStatus.Refreshed,
                         VelratoLicenseRefreshStatus.Revoked)}
             Catch ex As Exception
-                Return New VelratoLicenseRefreshResult With {
+                Return New SilaLicenseRefreshResult With {
                     .LicenseWork = work,
                     .Status = VelratoLicenseRefreshStatus.ServerUnavailable,
                     .Message = "تعذر تجديد إذن الاتصال السحابي."}
@@ -614,6 +614,6 @@ Partial Public Module VelratoActivationRuntime
     Private ReadOnly LicenseClockLock As New Object
     Private _offlineClockUtc As Date
     Private _offlineClock As Stopwatch
-    Private _localDeviceBindingStatus As VelratoDeviceBindingStatus = VelratoDeviceBindingStatus.VerificationRequired
+    Private _localDeviceBindingStatus As SilaDeviceBindingStatus = SilaDeviceBindingStatus.VerificationRequired
 
 End Module

@@ -25,7 +25,7 @@ Public NotInheritable Class VelratoAgentCompanyContext
     ''' </summary>
     Private Shared ReadOnly _cache As New Dictionary(Of String, Tuple(Of DateTime, String))(StringComparer.Ordinal)
 
-    Public Shared Function Lines(session As VelratoTelegramAuthSession) As String
+    Public Shared Function Lines(session As SilaTelegramAuthSession) As String
         Dim conn As String = ""
         Try
             conn = VelratoSqlExecutor.GetConnectionString()
@@ -120,7 +120,7 @@ Public NotInheritable Class VelratoAgentCompanyContext
     ''' نص مقتضب: عنوان المهمة + ماذا تنتظره (اختيار، مبلغ، حساب…). فارغ إذا لا معلّق.
     ''' </summary>
     Public Shared Function PendingDescription(chatId As Long) As String
-        Dim pend As VelratoPendingPlanSession = Nothing
+        Dim pend As SilaPendingPlanSession = Nothing
         Dim k As String = ""
         Try
             ' Both a lookup failure and no pending plan yield an empty string, meaning nothing

@@ -3,26 +3,26 @@ Public NotInheritable Class VelratoAgentDimensionTools
     Private Sub New()
     End Sub
 
-    Public Shared Function Create() As List(Of VelratoAgentTool)
-        Dim out As New List(Of VelratoAgentTool)()
+    Public Shared Function Create() As List(Of SilaAgentTool)
+        Dim out As New List(Of SilaAgentTool)()
         ' Each availability check is wrapped in SafeBool so a failing settings or schema read does
         ' not propagate from the check.
-        Dim AvailSubLedger As Func(Of VelratoAgentToolContext, Boolean) =
+        Dim AvailSubLedger As Func(Of SilaAgentToolContext, Boolean) =
             Function(ctx) VelratoAgentCoreTools.SafeBool(Function()
                                                           Return VelratoSubLedgerSettings.Load(ctx.ConnectionString).Enabled
                                                       End Function)
-        Dim AvailProjects As Func(Of VelratoAgentToolContext, Boolean) =
+        Dim AvailProjects As Func(Of SilaAgentToolContext, Boolean) =
             Function(ctx) VelratoAgentCoreTools.SafeBool(Function()
                                                           ' Projects need both the company flag and a ready
                                                           ' schema before the tools are offered.
                                                           Return ProjectsEnabled(ctx.ConnectionString) AndAlso VelratoProjectService.SchemaReady(ctx.ConnectionString)
                                                       End Function)
-        Dim AvailBranches As Func(Of VelratoAgentToolContext, Boolean) =
+        Dim AvailBranches As Func(Of SilaAgentToolContext, Boolean) =
             Function(ctx) VelratoAgentCoreTools.SafeBool(Function()
                                                           Return BranchesEnabled(ctx.ConnectionString) AndAlso VelratoBranchService.SchemaReady(ctx.ConnectionString)
                                                       End Function)
 
-        out.Add(New VelratoAgentTool() With {
+        out.Add(New SilaAgentTool() With {
             .Name = "subledger_summary",
             .Description = "ملخص الحسابات التحليلية لكل حساب إجمالي (العملاء، الموردون، الموظفون...): عدد الحسابات التحليلية، رصيد الإجمالي، مجموعها، والفرق. مع checks=true يعرض أسباب عدم المطابقة (قيود مباشرة على الحساب الإجمالي، تكرار بالاسم أو الهاتف...).",
             .Schema = DorteNex.ObjectSchema(New Newtonsoft.Json.Linq.JProperty() {
@@ -32,7 +32,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
             .IsAvailable = AvailSubLedger,
             .Handler = Function(ctx, args) Task.FromResult(ExecuteCaptured(ctx, Function() SubLedgerSummary(ctx, args), "BarSubLedger"))})
 
-        out.Add(New VelratoAgentTool() With {
+        out.Add(New SilaAgentTool() With {
             .Name = "debt_aging",
             .Description = "أعمار الديون للحسابات التحليلية (أقدم الفواتير أولًا): غير مستحق، حتى 30، 60، 90، 180، أكثر من 180 يومًا، مع الدفعات المقدمة وتجاوز سقف الائتمان. control = اسم الحساب الإجمالي أو نوعه (مثل العملاء أو الموردين) أو فارغ للكل. basis: document تاريخ المستند، due تاريخ الاستحقاق.",
             .Schema = DorteNex.ObjectSchema(New Newtonsoft.Json.Linq.JProperty() {
@@ -45,7 +45,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
             .IsAvailable = AvailSubLedger,
             .Handler = Function(ctx, args) Task.FromResult(ExecuteCaptured(ctx, Function() DebtAging(ctx, args), "BarSubLedger"))})
 
-        out.Add(New VelratoAgentTool() With {
+        out.Add(New SilaAgentTool() With {
             .Name = "party_card",
             .Description = "بطاقة الحساب التحليلي الموحدة لعميل/مورد: الحسابات المرتبطة، جهات الاتصال، سقف الائتمان، وكشف موحد للفترة.",
             .Schema = DorteNex.ObjectSchema(New Newtonsoft.Json.Linq.JProperty() {
@@ -57,7 +57,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
             .IsAvailable = Function(ctx) VelratoAgentCoreTools.SafeBool(Function() VelratoPartyService.SchemaReady(ctx.ConnectionString)),
             .Handler = Function(ctx, args) Task.FromResult(ExecuteCaptured(ctx, Function() PartyCard(ctx, args), "BarParty", "BarSubLedgerParties"))})
 
-        out.Add(New VelratoAgentTool() With {
+        out.Add(New SilaAgentTool() With {
             .Name = "list_projects",
             .Description = "قائمة المشاريع مع النوع والحالة والعميل وقيمة العقد والتكلفة التقديرية والفرع.",
             .Schema = DorteNex.ObjectSchema(New Newtonsoft.Json.Linq.JProperty() {
@@ -71,7 +71,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
             DorteNex.Prop("documents", "boolean", "أرفق قائمة مستندات المشروع PDF.", Nothing)}
         ' The shared period arguments are appended after the tool's own properties.
         statementProps.AddRange(DorteNex.PeriodProps())
-        out.Add(New VelratoAgentTool() With {
+        out.Add(New SilaAgentTool() With {
             .Name = "project_statement",
             .Description = "كشف المشروع: الإيرادات، المردودات، التكلفة، المواد، المصروفات، المقبوضات والمدفوعات، الربح وهامشه، ونسبة الإنجاز الزمنية. الفترة الافتراضية كل عمر المشروع.",
             .Schema = DorteNex.ObjectSchema(statementProps, "project"),
@@ -83,7 +83,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
             DorteNex.Prop("report", "string", "compare مقارنة الفروع (مبيعات، مشتريات، مقبوضات، مصروفات، ربح)، reconcile مطابقة جاري الفروع.", New String() {"compare", "reconcile"}),
             DorteNex.Prop("exclude_interbranch", "boolean", "استبعاد الحركات بين الفروع من المقارنة.", Nothing)}
         branchProps.AddRange(DorteNex.PeriodProps())
-        out.Add(New VelratoAgentTool() With {
+        out.Add(New SilaAgentTool() With {
             .Name = "branch_reports",
             .Description = "تقارير الفروع: مقارنة أداء الفروع، ومطابقة الحسابات الجارية بين الفروع. تُعرض فقط الفروع المسموحة للمستخدم.",
             .Schema = DorteNex.ObjectSchema(branchProps, "report"),
@@ -100,7 +100,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
     ''' scope refusals from DemandWholeLedgerScope, returns the generic unverified message, so no
     ''' partial or substitute figures are shown.
     ''' </summary>
-    Private Shared Function ExecuteCaptured(ctx As VelratoAgentToolContext, read As Func(Of VelratoAgentToolResult), ParamArray permissions() As String) As VelratoAgentToolResult
+    Private Shared Function ExecuteCaptured(ctx As SilaAgentToolContext, read As Func(Of SilaAgentToolResult), ParamArray permissions() As String) As SilaAgentToolResult
         Try
             Dim source = ctx.ConnectionString
             Dim userNo = ctx.Session.UserNo
@@ -112,7 +112,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
             ' Any one of the listed fields is enough. It is re-evaluated here against a fresh
             ' subject, separately from the tool's AnyPermission list.
             If Not permissions.Any(Function(field) VelratoPermissionEvaluator.EvaluateLegacyPermissionFor(reportSubject, field, False).ExecuteAllowed) Then
-                Return VelratoAgentToolResult.Fail("لا تملك صلاحية هذا التقرير في مصدر البيانات الحالي.")
+                Return SilaAgentToolResult.Fail("لا تملك صلاحية هذا التقرير في مصدر البيانات الحالي.")
             End If
             Dim settings As New DataTable()
             Using cn As New System.Data.SqlClient.SqlConnection(source),
@@ -151,7 +151,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
                     ' The result is already computed at this point, but it is returned only if the
                     ' generation still matches.
                     If generation <> VelratoPermissionEvaluator.GenerationForReader(source, userNo) Then
-                        Return VelratoAgentToolResult.Fail("تغيرت صلاحيات التقرير أثناء القراءة؛ أعد الطلب للحصول على نتيجة جديدة.")
+                        Return SilaAgentToolResult.Fail("تغيرت صلاحيات التقرير أثناء القراءة؛ أعد الطلب للحصول على نتيجة جديدة.")
                     End If
                     Return result
                 End Using
@@ -159,13 +159,13 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Catch ex As ArgumentException
             ' Validation messages such as the invalid-date text from ParseDate are passed to the
             ' user unchanged.
-            Return VelratoAgentToolResult.Fail(ex.Message)
+            Return SilaAgentToolResult.Fail(ex.Message)
         Catch
-            Return VelratoAgentToolResult.Fail("FINANCIAL_UNVERIFIED: تعذر تثبيت بيانات التقرير ونطاق صلاحياته؛ لم تُحسب أرقام بديلة. أعد الطلب أو افتح التقرير الأصلي.")
+            Return SilaAgentToolResult.Fail("FINANCIAL_UNVERIFIED: تعذر تثبيت بيانات التقرير ونطاق صلاحياته؛ لم تُحسب أرقام بديلة. أعد الطلب أو افتح التقرير الأصلي.")
         End Try
     End Function
 
-    Private Shared Function FreshPermission(ctx As VelratoAgentToolContext, field As String, Optional fallback As Boolean = False) As Boolean
+    Private Shared Function FreshPermission(ctx As SilaAgentToolContext, field As String, Optional fallback As Boolean = False) As Boolean
         Return VelratoPermissionEvaluator.EvaluateLegacyPermissionFor(CaptureSubject(ctx), field, fallback).ExecuteAllowed
     End Function
 
@@ -173,7 +173,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
     ''' User 0 always sees cost. HideFatoraDetails falls back to True, so if that field cannot be
     ''' evaluated, cost is hidden.
     ''' </summary>
-    Private Shared Function CanReadCost(ctx As VelratoAgentToolContext) As Boolean
+    Private Shared Function CanReadCost(ctx As SilaAgentToolContext) As Boolean
         If ctx.Session.UserNo = 0 Then Return True
         Return FreshPermission(ctx, "ShowSarPay") AndAlso
                Not FreshPermission(ctx, "HideFatoraDetails", True)
@@ -208,7 +208,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
     ''' Results come back through the ByRef arguments. A branchID of 0 with a True return means no
     ''' branch filter. On False, errorText holds the message for the user.
     ''' </summary>
-    Friend Shared Function ResolveBranchScope(ctx As VelratoAgentToolContext, branchText As String, ByRef branchID As Long, ByRef mainBranchID As Long, ByRef errorText As String) As Boolean
+    Friend Shared Function ResolveBranchScope(ctx As SilaAgentToolContext, branchText As String, ByRef branchID As Long, ByRef mainBranchID As Long, ByRef errorText As String) As Boolean
         branchID = 0 : mainBranchID = 0 : errorText = ""
         Dim enabled = BranchesEnabled(ctx.ConnectionString)
         ' In a single-line If, both statements after Then run only when the condition holds.
@@ -258,7 +258,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
     ''' Nothing means unrestricted. An empty set means no branch is allowed, which callers must keep
     ''' separate from Nothing.
     ''' </summary>
-    Friend Shared Function AllowedBranches(ctx As VelratoAgentToolContext) As HashSet(Of Long)
+    Friend Shared Function AllowedBranches(ctx As SilaAgentToolContext) As HashSet(Of Long)
         If VelratoPermissionEvaluator.EvaluateLegacyPermissionFor(CaptureSubject(ctx), "ShowAllBranches", False).ExecuteAllowed Then Return Nothing
         Return New HashSet(Of Long)(VelratoBranchService.AllowedBranchIds(ctx.ConnectionString, ctx.Session.UserNo))
     End Function
@@ -267,7 +267,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
     ''' The subject is rebuilt on every call, so each permission check reads current state. The
     ''' snapshot must belong to the same user number.
     ''' </summary>
-    Private Shared Function CaptureSubject(ctx As VelratoAgentToolContext) As VelratoPermissionSubject
+    Private Shared Function CaptureSubject(ctx As SilaAgentToolContext) As SilaPermissionSubject
         If ctx Is Nothing OrElse ctx.Session Is Nothing OrElse ctx.Session.UserNo < 0 Then
             Throw New InvalidOperationException("تعذر التحقق من هوية قارئ التقرير.")
         End If
@@ -281,7 +281,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Dim data = VelratoPermissionDiagnostics.LoadLegacyRow(userNo, source)
         ' Only user 0 may have no legacy row. Every other user needs one to define their scope.
         If userNo <> 0 AndAlso data Is Nothing Then Throw New InvalidOperationException("تعذر تثبيت نطاق المستخدم.")
-        Return VelratoPermissionSubject.ForUser(userNo, data, snapshot)
+        Return SilaPermissionSubject.ForUser(userNo, data, snapshot)
     End Function
 
     Private Shared Function BranchesEnabled(source As String) As Boolean
@@ -312,12 +312,12 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Throw New ArgumentException("التاريخ غير صالح؛ اكتب التاريخ بصيغة yyyy-MM-dd.")
     End Function
 
-    Private Shared Function SubLedgerSummary(ctx As VelratoAgentToolContext, args As Newtonsoft.Json.Linq.JObject) As VelratoAgentToolResult
+    Private Shared Function SubLedgerSummary(ctx As SilaAgentToolContext, args As Newtonsoft.Json.Linq.JObject) As SilaAgentToolResult
         Dim cs = ctx.ConnectionString
         DemandWholeLedgerScope(ctx)
         Dim asOf = ParseDate(DorteNex.Str(args, "as_of"), DateTime.Today)
         Dim controls = VelratoSubLedgerControlService.LoadControls(cs)
-        If controls.Count = 0 Then Return VelratoAgentToolResult.Text("لا توجد حسابات إجمالية معرفة للحساب التحليلي.", 0)
+        If controls.Count = 0 Then Return SilaAgentToolResult.Text("لا توجد حسابات إجمالية معرفة للحساب التحليلي.", 0)
         Dim table = VelratoSubLedgerReportService.LoadSummary(cs, controls, VelratoSubLedgerControlService.ChartMode(), asOf)
         Dim sb As New System.Text.StringBuilder("ملخص الحسابات التحليلية حتى " & asOf.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & vbLf)
         sb.AppendLine(DorteNex.TableForModel(table, 30, 3000))
@@ -326,10 +326,10 @@ Public NotInheritable Class VelratoAgentDimensionTools
             sb.AppendLine("فحوص المطابقة:")
             sb.AppendLine(DorteNex.TableForModel(checks, 30, 3000))
         End If
-        Return VelratoAgentToolResult.Text(sb.ToString(), table.Rows.Count)
+        Return SilaAgentToolResult.Text(sb.ToString(), table.Rows.Count)
     End Function
 
-    Private Shared Function DebtAging(ctx As VelratoAgentToolContext, args As Newtonsoft.Json.Linq.JObject) As VelratoAgentToolResult
+    Private Shared Function DebtAging(ctx As SilaAgentToolContext, args As Newtonsoft.Json.Linq.JObject) As SilaAgentToolResult
         Dim cs = ctx.ConnectionString
         DemandWholeLedgerScope(ctx, True)
         Dim asOf = ParseDate(DorteNex.Str(args, "as_of"), DateTime.Today)
@@ -343,7 +343,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
             controls = controls.Where(Function(c) VelratoCanonicalTerms.NormalizeArabic(If(c.TreeName, "")).ToLowerInvariant().Contains(ctrlFilter) _
                                      OrElse VelratoCanonicalTerms.NormalizeArabic(VelratoSubLedgerControlService.PartyTypeCaption(c.PartyType)).ToLowerInvariant().Contains(ctrlFilter)).ToList()
         End If
-        If controls.Count = 0 Then Return VelratoAgentToolResult.Text("لم أجد حسابًا إجماليًا مطابقًا.", 0)
+        If controls.Count = 0 Then Return SilaAgentToolResult.Text("لم أجد حسابًا إجماليًا مطابقًا.", 0)
         Dim visibleOnly As Long = 0
         Dim subject = CaptureSubject(ctx)
         ' A value of 0 means no cost-center filter. This happens for user 0 and for users allowed
@@ -377,7 +377,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
         For Each internalColumn In {"ControlID", "TreeID", "PartyType"}
             If topTable.Columns.Contains(internalColumn) Then topTable.Columns.Remove(internalColumn)
         Next
-        Dim result As New VelratoAgentToolResult() With {.RowCount = table.Rows.Count}
+        Dim result As New SilaAgentToolResult() With {.RowCount = table.Rows.Count}
         ' A PDF is produced only when asked for and when there is at least one row.
         If DorteNex.Str(args, "output").ToLowerInvariant() = "pdf" AndAlso table.Rows.Count > 0 Then
             ' The PDF subtitle is the first line of the totals text, which holds the date and the
@@ -405,12 +405,12 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Return total
     End Function
 
-    Private Shared Function PartyCard(ctx As VelratoAgentToolContext, args As Newtonsoft.Json.Linq.JObject) As VelratoAgentToolResult
+    Private Shared Function PartyCard(ctx As SilaAgentToolContext, args As Newtonsoft.Json.Linq.JObject) As SilaAgentToolResult
         Dim cs = ctx.ConnectionString
         DemandWholeLedgerScope(ctx)
         ' On web turns the account text goes through AccountTextForLegacy before it is resolved.
         Dim resolved = VelratoTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = If(VelratoAssistantGateway.IsWebTurn, VelratoAgentCoreTools.AccountTextForLegacy(DorteNex.Str(args, "account"), ctx), DorteNex.Str(args, "account"))}, "account", ctx.LogContext)
-        If resolved Is Nothing OrElse Not resolved.IsResolved Then Return VelratoAgentToolResult.Fail("الحساب غير محدد بدقة. استعمل find_account أولًا.")
+        If resolved Is Nothing OrElse Not resolved.IsResolved Then Return SilaAgentToolResult.Fail("الحساب غير محدد بدقة. استعمل find_account أولًا.")
         Dim TreeID = resolved.ResolvedEntity.Id.Value
         Dim partyID = VelratoPartyService.FindByTreeID(cs, TreeID)
         Dim sb As New System.Text.StringBuilder()
@@ -445,7 +445,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Dim statement = VelratoPartyService.LoadStatement(cs, trees, f, t)
         sb.AppendLine("الكشف الموحد من " & f.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & " إلى " & t.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & ":")
         sb.AppendLine(DorteNex.TableForModel(statement, 25, 3000))
-        Return VelratoAgentToolResult.Text(sb.ToString(), statement.Rows.Count)
+        Return SilaAgentToolResult.Text(sb.ToString(), statement.Rows.Count)
     End Function
 
     Private Shared Function SingleRow(table As DataTable, row As DataRow) As DataTable
@@ -453,7 +453,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Return result
     End Function
 
-    Private Shared Function ListProjects(ctx As VelratoAgentToolContext, args As Newtonsoft.Json.Linq.JObject) As VelratoAgentToolResult
+    Private Shared Function ListProjects(ctx As SilaAgentToolContext, args As Newtonsoft.Json.Linq.JObject) As SilaAgentToolResult
         Dim cs = ctx.ConnectionString
         ' The branch scope is looked up only when branches are enabled. Otherwise no branch filter
         ' applies.
@@ -493,13 +493,13 @@ Public NotInheritable Class VelratoAgentDimensionTools
                 out.Rows.Add(values.ToArray())
             End If
         Next
-        Return VelratoAgentToolResult.Text("المشاريع:" & vbLf & DorteNex.TableForModel(out, 40, 4000), out.Rows.Count)
+        Return SilaAgentToolResult.Text("المشاريع:" & vbLf & DorteNex.TableForModel(out, 40, 4000), out.Rows.Count)
     End Function
 
-    Private Shared Function ProjectStatement(ctx As VelratoAgentToolContext, args As Newtonsoft.Json.Linq.JObject) As VelratoAgentToolResult
+    Private Shared Function ProjectStatement(ctx As SilaAgentToolContext, args As Newtonsoft.Json.Linq.JObject) As SilaAgentToolResult
         Dim cs = ctx.ConnectionString
         Dim projectID = ResolveProjectId(cs, DorteNex.Str(args, "project"))
-        If projectID <= 0 Then Return VelratoAgentToolResult.Fail("لم أحدد المشروع بدقة. استعمل list_projects.")
+        If projectID <= 0 Then Return SilaAgentToolResult.Fail("لم أحدد المشروع بدقة. استعمل list_projects.")
         If BranchesEnabled(cs) Then
             Dim allowed = AllowedBranches(ctx)
             If allowed IsNot Nothing Then
@@ -510,7 +510,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
                 If projectRow Is Nothing Then Throw New InvalidOperationException("Project not available")
                 Dim issuerBranch = If(IsDBNull(projectRow("BranchID")), CLng(0), Convert.ToInt64(projectRow("BranchID"), System.Globalization.CultureInfo.InvariantCulture))
                 If issuerBranch <= 0 Then issuerBranch = VelratoBranchSession.MainBranchId(cs)
-                If Not allowed.Contains(issuerBranch) Then Return VelratoAgentToolResult.Fail("المشروع خارج نطاق الفروع المسموحة للمستخدم.")
+                If Not allowed.Contains(issuerBranch) Then Return SilaAgentToolResult.Fail("المشروع خارج نطاق الفروع المسموحة للمستخدم.")
             End If
         End If
         Dim f As DateTime? = Nothing, t As DateTime? = Nothing
@@ -544,7 +544,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Dim progress = stmt.TimeProgress(DateTime.Today)
         If progress.HasValue Then sb.AppendLine("الإنجاز الزمني: " & progress.Value.ToString(Globalization.CultureInfo.InvariantCulture) & "%")
         ' RowCount is the statement's document count, not a table row count.
-        Dim result As New VelratoAgentToolResult() With {.RowCount = stmt.DocumentCount}
+        Dim result As New SilaAgentToolResult() With {.RowCount = stmt.DocumentCount}
         If DorteNex.Bool(args, "documents", False) Then
             Dim docs = VelratoProjectStatementService.ReadMovement(cs, projectID, f, t, 0, 0, 5000, "", 0)
             If Not canRead Then
@@ -564,7 +564,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
         Return result
     End Function
 
-    Private Shared Function BranchReports(ctx As VelratoAgentToolContext, args As Newtonsoft.Json.Linq.JObject) As VelratoAgentToolResult
+    Private Shared Function BranchReports(ctx As SilaAgentToolContext, args As Newtonsoft.Json.Linq.JObject) As SilaAgentToolResult
         Dim cs = ctx.ConnectionString
         Dim allowed = AllowedBranches(ctx)
         Dim f As DateTime, t As DateTime
@@ -587,7 +587,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
                 table.Columns.Remove(col)
             Next
         End If
-        Return VelratoAgentToolResult.Text(title & vbLf & DorteNex.TableForModel(table, 40, 4000), table.Rows.Count)
+        Return SilaAgentToolResult.Text(title & vbLf & DorteNex.TableForModel(table, 40, 4000), table.Rows.Count)
     End Function
 
     ''' <summary>
@@ -595,7 +595,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
     ''' accounts or cost center. Instead of returning figures wider than the user's scope, they
     ''' refuse when one of those limits applies.
     ''' </summary>
-    Private Shared Sub DemandWholeLedgerScope(ctx As VelratoAgentToolContext, Optional costFilterSupported As Boolean = False)
+    Private Shared Sub DemandWholeLedgerScope(ctx As SilaAgentToolContext, Optional costFilterSupported As Boolean = False)
         Dim subject = CaptureSubject(ctx)
         ' AllowedBranches returns Nothing only for users who may see all branches. Any branch
         ' restriction, even one branch, is refused here.
@@ -614,7 +614,7 @@ Public NotInheritable Class VelratoAgentDimensionTools
     ''' User 0 has no scope limit and gets 0. For other users a missing row, a missing column or a
     ''' NULL value throws instead of being read as 0, which would mean no restriction.
     ''' </summary>
-    Private Shared Function SecurityNumber(subject As VelratoPermissionSubject, field As String) As Long
+    Private Shared Function SecurityNumber(subject As SilaPermissionSubject, field As String) As Long
         If subject.UserNo = 0 Then Return 0
         If subject.LegacyRow Is Nothing OrElse Not subject.HasLegacyColumn(field) OrElse
            IsDBNull(subject.LegacyRow(field)) Then Throw New InvalidOperationException("Incomplete security scope")

@@ -97,7 +97,7 @@ Public NotInheritable Class VelratoAgentEntityScoring
     ''' قرار: FOUND / AMBIGUOUS / NOT_FOUND. إن وُجد كيان محلول بشبه تام يُستخدم مباشرة،
     ''' وإلا تُوزن الاقتراحات. where (إن أُعطي) يفك التعارض بمكان الكيان داخل الدليل.
     ''' </summary>
-    Public Shared Function Decide(kind As String, query As String, resolution As VelratoEntityResolutionResult, Optional [where] As IDictionary(Of Integer, String) = Nothing) As VelratoAgentToolResult
+    Public Shared Function Decide(kind As String, query As String, resolution As SilaEntityResolutionResult, Optional [where] As IDictionary(Of Integer, String) = Nothing) As SilaAgentToolResult
         Dim cands As New List(Of Candidate)()
         ' The query is flattened to one line before the digit check, the scoring and the echo
         ' into result text.
@@ -111,7 +111,7 @@ Public NotInheritable Class VelratoAgentEntityScoring
                 String.Equals(er.MatchMode, "exact", StringComparison.OrdinalIgnoreCase),
                 True, query.All(Function(ch) Char.IsDigit(ch)) AndAlso query.Length > 0)
             If resolutionIsSafe Then
-                Return VelratoAgentToolResult.Text("FOUND id=" & er.Id.Value.ToString(CultureInfo.InvariantCulture) & " name=" & VelratoTreeResolver.OneLine(er.Name) &
+                Return SilaAgentToolResult.Text("FOUND id=" & er.Id.Value.ToString(CultureInfo.InvariantCulture) & " name=" & VelratoTreeResolver.OneLine(er.Name) &
                                 If(String.IsNullOrWhiteSpace(er.Code), "", " code=" & er.Code) & " confidence=1" & WhereLine([where], er.Id.Value), 1)
             End If
             ' المطابقة الرئيسية كاحتواء/اقتراح واحد → وزنها أولًا (لا تُغرق بمنافع الاحتواء) لكن بعتبة
@@ -135,7 +135,7 @@ Public NotInheritable Class VelratoAgentEntityScoring
 
         ' Reached when resolution is Nothing or yields no candidates.
         If cands.Count = 0 Then
-            Return VelratoAgentToolResult.Text("NOT_FOUND: لا يوجد " & kind & " يطابق «" & query & "». جرّب جزءًا من الاسم أو اسأل المستخدم.", 0)
+            Return SilaAgentToolResult.Text("NOT_FOUND: لا يوجد " & kind & " يطابق «" & query & "». جرّب جزءًا من الاسم أو اسأل المستخدم.", 0)
         End If
 
         ' OrderByDescending is stable, so equal scores keep insertion order with the resolved
@@ -145,7 +145,7 @@ Public NotInheritable Class VelratoAgentEntityScoring
         Dim second As Decimal = If(cands.Count > 1, cands(1).Score, 0D)
 
         If best.Score >= Threshold AndAlso (best.Score - second) >= Margin Then
-            Return VelratoAgentToolResult.Text("FOUND id=" & best.Id.ToString(CultureInfo.InvariantCulture) & " name=" & best.Name &
+            Return SilaAgentToolResult.Text("FOUND id=" & best.Id.ToString(CultureInfo.InvariantCulture) & " name=" & best.Name &
                                 If(best.Detail = "", "", " code=" & best.Detail) & " confidence=" & Math.Min(best.Score, 0.99D).ToString("0.00", CultureInfo.InvariantCulture) & WhereLine([where], best.Id), 1)
         End If
 
@@ -160,7 +160,7 @@ Public NotInheritable Class VelratoAgentEntityScoring
             ' trimmed. With neither code nor parent, the brackets are omitted.
             sb.AppendLine("- id=" & c.Id.ToString(CultureInfo.InvariantCulture) & " " & c.Name & If(c.Detail = "" AndAlso wl = "", "", " (" & c.Detail & If(c.Detail = "", wl.TrimStart("،"c, " "c), wl) & ")") & " ثقة=" & c.Score.ToString("0.00", CultureInfo.InvariantCulture))
         Next
-        Return VelratoAgentToolResult.Text(sb.ToString().Trim(), cands.Count)
+        Return SilaAgentToolResult.Text(sb.ToString().Trim(), cands.Count)
     End Function
 
     Private Shared Function ScoreOneLine(query As String, name As String) As Decimal

@@ -41,7 +41,7 @@ Public NotInheritable Class VelratoAgentRuntime
     ''' قرب الحارس قبل محاولة ربط جلسة الوكيل. /new و /forget لإدارة الذاكرة،
     ''' /mode لشرح آلية اختيار النموذج والوضع الحالي.
     ''' </summary>
-    Public Shared Function TryHandleCommand(chatId As Long, text As String, logContext As VelratoAiLogContext, ByRef result As VelratoProcessResult) As Boolean
+    Public Shared Function TryHandleCommand(chatId As Long, text As String, logContext As SilaAiLogContext, ByRef result As SilaProcessResult) As Boolean
         result = Nothing
         Dim raw As String = If(text, "").Trim()
         If Not raw.StartsWith("/", StringComparison.Ordinal) Then Return False
@@ -51,7 +51,7 @@ Public NotInheritable Class VelratoAgentRuntime
 
         ' الأوامر الإدارية (/trace /users /approve /block) تخص المجموعة 1 فقط، ويجب اكتشافها قبل استدعاء
         ' ربط جلسة الوكيل حتى لا تسحبها الجلسة القديمة إلى الحوار الطبيعي.
-        Dim session As VelratoTelegramAuthSession = Nothing
+        Dim session As SilaTelegramAuthSession = Nothing
         ' No command is handled for a chat without an authenticated session; it falls through as
         ' ordinary text.
         If Not VelratoTelegramAuthService.TryGetAuthenticatedSession(chatId, session, logContext) Then Return False
@@ -61,14 +61,14 @@ Public NotInheritable Class VelratoAgentRuntime
                 ' بدء محادثة جديدة بلا سجلّ.
                 VelratoAgentConversationStore.CloseConversation(chatId, session.UserNo)
                 VelratoAiSessionStore.RemovePendingPlansByChat(chatId, logContext) ' لتفادي بقاء أثر دورة سابقة
-                result = VelratoProcessResult.CreateSuccess("بدأنا محادثة جديدة. ما الذي تريد معرفته؟", "", 0, "agent_command", "", "", "", "application/pdf")
+                result = SilaProcessResult.CreateSuccess("بدأنا محادثة جديدة. ما الذي تريد معرفته؟", "", 0, "agent_command", "", "", "", "application/pdf")
                 Return True
             Case "/forget", "/انسى"
                 VelratoAgentConversationStore.ForgetUser(chatId, session.UserNo)
-                result = VelratoProcessResult.CreateSuccess("تم حذف ذاكرة محادثاتك وتفضيلاتك المحفوظة لدى المساعد.", "", 0, "agent_command", "", "", "", "application/pdf")
+                result = SilaProcessResult.CreateSuccess("تم حذف ذاكرة محادثاتك وتفضيلاتك المحفوظة لدى المساعد.", "", 0, "agent_command", "", "", "", "application/pdf")
                 Return True
             Case "/mode", "/agent"
-                result = VelratoProcessResult.CreateSuccess(DescribeMode(), "", 0, "agent_command", "", "", "", "application/pdf")
+                result = SilaProcessResult.CreateSuccess(DescribeMode(), "", 0, "agent_command", "", "", "", "application/pdf")
                 Return True
             Case "/trace"
                 ' For non-admins this returns False so the text reaches the normal conversation
@@ -78,11 +78,11 @@ Public NotInheritable Class VelratoAgentRuntime
                 SyncLock _syncRoot
                     _lastTrace.TryGetValue(chatId, last)
                 End SyncLock
-                result = VelratoProcessResult.CreateSuccess(If(String.IsNullOrWhiteSpace(last), "لا يوجد أثر لدورة سابقة في هذه المحادثة.", last), "", 0, "agent_command", "", "", "", "application/pdf")
+                result = SilaProcessResult.CreateSuccess(If(String.IsNullOrWhiteSpace(last), "لا يوجد أثر لدورة سابقة في هذه المحادثة.", last), "", 0, "agent_command", "", "", "", "application/pdf")
                 Return True
             Case "/users"
                 If session.GroupNo <> 1 Then Return False
-                result = VelratoProcessResult.CreateSuccess(DescribeBindings(), "", 0, "agent_command", "", "", "", "application/pdf")
+                result = SilaProcessResult.CreateSuccess(DescribeBindings(), "", 0, "agent_command", "", "", "", "application/pdf")
                 Return True
             Case "/approve", "/block"
                 If session.GroupNo <> 1 Then Return False
@@ -90,12 +90,12 @@ Public NotInheritable Class VelratoAgentRuntime
                 ' The id is parsed with the invariant culture. A missing or non-numeric id still
                 ' counts as handled and returns a usage message.
                 If parts.Length < 2 OrElse Not Long.TryParse(parts(1), Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, telegramUserId) Then
-                    result = VelratoProcessResult.CreateFailure("اكتب الأمر مع رقم معرّف Telegram، مثل: " & cmd & " 123456789", "")
+                    result = SilaProcessResult.CreateFailure("اكتب الأمر مع رقم معرّف Telegram، مثل: " & cmd & " 123456789", "")
                     Return True
                 End If
                 Dim affected As Integer = VelratoTelegramAccessGuard.SetBindingStatus(telegramUserId, If(cmd = "/approve", "approved", "blocked"), session.UserNo)
                 ' Zero affected rows means the id has no binding row.
-                result = VelratoProcessResult.CreateSuccess(If(affected > 0, If(cmd = "/approve", "تم اعتماد المعرّف ", "تم إيقاف المعرّف ") & telegramUserId.ToString(Globalization.CultureInfo.InvariantCulture) & ".", "لم أجد هذا المعرّف في سجل مستخدمي البوت."), "", affected, "agent_command", "", "", "", "application/pdf")
+                result = SilaProcessResult.CreateSuccess(If(affected > 0, If(cmd = "/approve", "تم اعتماد المعرّف ", "تم إيقاف المعرّف ") & telegramUserId.ToString(Globalization.CultureInfo.InvariantCulture) & ".", "لم أجد هذا المعرّف في سجل مستخدمي البوت."), "", affected, "agent_command", "", "", "", "application/pdf")
                 Return True
             Case Else
                 Return False
@@ -127,7 +127,7 @@ Public NotInheritable Class VelratoAgentRuntime
     ''' يكشف الرد المنطوق (دون أثر تنفيذ حقيقي) أنه يدّعي بعرض المستند.
     ''' </summary>
     Friend Shared Function ClaimsDraft(text As String) As Boolean
-        Return VelratoAgentCommitments.ClaimsDraft(text)
+        Return SilaAgentCommitments.ClaimsDraft(text)
     End Function
 
 #End Region

@@ -234,7 +234,7 @@ Public NotInheritable Class VelratoAiCapabilities
     ''' هل يظهر هذا البند للمستخدم؟ يظهر إن لم يحتج شيئًا، أو كانت أداته متاحة له، أو كان نوع المستند
     ''' مسجلًا ووضع المستندات مفعّلًا ولا يُمنع إنشاؤه.
     ''' </summary>
-    Private Shared Function Available(item As Item, allowedTools As HashSet(Of String), ctx As VelratoAgentToolContext) As Boolean
+    Private Shared Function Available(item As Item, allowedTools As HashSet(Of String), ctx As SilaAgentToolContext) As Boolean
         ' An empty Needs means always available. Any prefix other than "tool:" or "doc:" falls
         ' through to False and hides the item.
         If item.Needs = "" Then Return True
@@ -253,14 +253,14 @@ Public NotInheritable Class VelratoAiCapabilities
     ''' <summary>
     ''' The set ignores case, which the "tool:" check in Available relies on.
     ''' </summary>
-    Private Shared Function ToolNames(ctx As VelratoAgentToolContext) As HashSet(Of String)
+    Private Shared Function ToolNames(ctx As SilaAgentToolContext) As HashSet(Of String)
         Return New HashSet(Of String)(VelratoAiTools.ForContext(ctx).Select(Function(t) t.Name), StringComparer.OrdinalIgnoreCase)
     End Function
 
     ''' <summary>
     ''' جواب «؟»: ما يُتاح في جزء الشاشة الحالية، وإلا ملخص كل الأجزاء، مع أمثلة مقترحة.
     ''' </summary>
-    Public Shared Function AnswerQuestionMark(ctx As VelratoAgentToolContext, screenLine As String) As VelratoProcessResult
+    Public Shared Function AnswerQuestionMark(ctx As SilaAgentToolContext, screenLine As String) As SilaProcessResult
         ' Built once and reused for every item check in this answer.
         Dim allowedTools = ToolNames(ctx)
         Dim current = AreaOf(screenLine)
@@ -301,18 +301,18 @@ Public NotInheritable Class VelratoAiCapabilities
         ' Examples go on one marker line after the trimmed text, joined by " | ". Distinct can
         ' leave fewer than three.
         If examples.Count > 0 Then text &= vbLf & "[[اقتراحات: " & String.Join(" | ", examples.Distinct().Take(3)) & "]]"
-        Dim cm = VelratoAgentCommitments.Current
+        Dim cm = SilaAgentCommitments.Current
         ' Without a current commitments object, the text is returned as built.
         If cm IsNot Nothing Then text = cm.TakeSuggestions(text)
-        Return VelratoProcessResult.CreateSuccess(text, "", 0, "silaai_capabilities", "", "", "", "application/pdf")
+        Return SilaProcessResult.CreateSuccess(text, "", 0, "silaai_capabilities", "", "", "", "application/pdf")
     End Function
 
     ''' <summary>ماذا أستطيع: أجزاء سيلا أو جزء واحد كما هو لهذا المستخدم الآن.</summary>
-    Public Shared Function Tool() As VelratoAgentTool
+    Public Shared Function Tool() As SilaAgentTool
         ' The area description lists every key and title from Areas, so a new area appears in
         ' the schema without further edits. The required list is empty, so area may be
         ' omitted.
-        Return New VelratoAgentTool With {
+        Return New SilaAgentTool With {
             .Name = "my_capabilities",
             .Description = "ما أستطيعه أنا (سيلا AI) لهذا المستخدم فعلًا، في جزء من النظام أو في كل الأجزاء، بعد صلاحياته وترخيصه. استعملها لكل سؤال «ماذا تستطيع؟ ماذا تفعل في المبيعات/المخزون/هذه الشاشة؟ ما مزاياك؟». أجب منها حرفيًا بالأمثلة، ولا تَعِد بشيء ليس فيها.",
             .Schema = VelratoAgentText.ObjectSchema({
@@ -322,7 +322,7 @@ Public NotInheritable Class VelratoAiCapabilities
         }
     End Function
 
-    Private Shared Function Describe(ctx As VelratoAgentToolContext, areaText As String) As VelratoAgentToolResult
+    Private Shared Function Describe(ctx As SilaAgentToolContext, areaText As String) As SilaAgentToolResult
         Dim allowedTools = ToolNames(ctx)
         ' A blank area and an area text that matches nothing both leave only as Nothing, so
         ' either way every area is listed.
@@ -347,6 +347,6 @@ Public NotInheritable Class VelratoAiCapabilities
                 sb.AppendLine("(غير متاح له الآن: " & String.Join("؛ ", notMine.Select(Function(x) x.Text)) & " — يحتاج صلاحية أو ترخيصًا.)")
             End If
         Next
-        Return VelratoAgentToolResult.Text("CAPABILITIES (لهذا المستخدم فعلًا؛ أجب منها بالأمثلة):" & vbLf & sb.ToString().Trim(), 0)
+        Return SilaAgentToolResult.Text("CAPABILITIES (لهذا المستخدم فعلًا؛ أجب منها بالأمثلة):" & vbLf & sb.ToString().Trim(), 0)
     End Function
 End Class

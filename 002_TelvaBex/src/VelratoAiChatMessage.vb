@@ -6,7 +6,7 @@ Imports Newtonsoft.Json.Linq
 ''' عند تمرير نتائج الأدوات في حلقة الـ Agent.
 ''' </summary>
 Public Class VelratoAiChatMessage
-    Public Property Role As VelratoAiChatRole
+    Public Property Role As SilaAiChatRole
     Public Property Text As String = ""
 
     ''' <summary>فقط عند Role=Assistant، متى الجواب طلب تنفيذ أداة.</summary>
@@ -33,11 +33,11 @@ Public Class VelratoAiChatMessage
     ''' them never hold Nothing in their string fields.
     ''' </summary>
     Public Shared Function FromUser(text As String) As VelratoAiChatMessage
-        Return New VelratoAiChatMessage() With {.Role = VelratoAiChatRole.User, .Text = If(text, "")}
+        Return New VelratoAiChatMessage() With {.Role = SilaAiChatRole.User, .Text = If(text, "")}
     End Function
 
     Public Shared Function FromAssistant(text As String) As VelratoAiChatMessage
-        Return New VelratoAiChatMessage() With {.Role = VelratoAiChatRole.Assistant, .Text = If(text, "")}
+        Return New VelratoAiChatMessage() With {.Role = SilaAiChatRole.Assistant, .Text = If(text, "")}
     End Function
 
     ''' <summary>
@@ -46,7 +46,7 @@ Public Class VelratoAiChatMessage
     ''' </summary>
     Public Shared Function FromToolResult(callId As String, toolName As String, content As String, Optional isError As Boolean = False) As VelratoAiChatMessage
         Return New VelratoAiChatMessage() With {
-            .Role = VelratoAiChatRole.Tool,
+            .Role = SilaAiChatRole.Tool,
             .ToolCallId = If(callId, ""),
             .ToolName = If(toolName, ""),
             .Text = If(content, ""),

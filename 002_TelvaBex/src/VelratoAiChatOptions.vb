@@ -17,7 +17,7 @@ Public Class VelratoAiChatOptions
     ''' </summary>
     Public Property Effort As String = "low"
 
-    Public Property LogContext As VelratoAiLogContext
+    Public Property LogContext As SilaAiLogContext
 
     ''' <summary>الاستعلام الخام لقياس الحجم في سجل الكوتة.</summary>
     Public Property UserQuestionForQuota As String = ""

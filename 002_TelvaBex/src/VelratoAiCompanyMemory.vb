@@ -29,26 +29,26 @@ Public NotInheritable Class VelratoAiCompanyMemory
     Private Sub New()
     End Sub
 
-    Public Shared Function RememberTool() As VelratoAgentTool
-        Return New VelratoAgentTool With {
+    Public Shared Function RememberTool() As SilaAgentTool
+        Return New SilaAgentTool With {
             .Name = "remember_fact",
             .Description = "يحفظ حقيقة عن الشركة أو طريقة عملها في ذاكرة alronor AI داخل قاعدة بيانات الشركة، لتُستعمل في كل محادثة لاحقة: الحساب الذي يقصدونه بكلمة ما، الخزينة أو الدفتر المعتاد، اسم مختصر لعميل، قاعدة عمل داخلية. استعملها حين يقول المستخدم «تذكّر…» أو حين يؤكد لك معلومة ستتكرر (اسأله «أحفظها؟» أولًا). المدير يحفظ للشركة كلها، وغيره لنفسه فقط. لا تحفظ أرقامًا متغيرة (أرصدة، مبيعات) ولا أسرارًا.",
             .Schema = DorteNex.ObjectSchema(New JProperty() {
                 DorteNex.Prop("topic", "string", "موضوع قصير ثابت بالإنجليزية بلا مسافات، مثل electricity_account أو sales_cashbox (يحل محل الحقيقة السابقة بالموضوع نفسه).", Nothing),
                 DorteNex.Prop("fact", "string", "الحقيقة بجملة عربية قصيرة واضحة (حتى 300 حرف)، مثل: حساب مصروف الكهرباء هو «كهرباء ومياه» رقم 5101.", Nothing)},
                 New String() {"topic", "fact"}),
-            .Handler = Function(ctx As VelratoAgentToolContext, args As JObject) Task.FromResult(Remember(ctx, args))
+            .Handler = Function(ctx As SilaAgentToolContext, args As JObject) Task.FromResult(Remember(ctx, args))
         }
     End Function
 
-    Public Shared Function ForgetTool() As VelratoAgentTool
-        Return New VelratoAgentTool With {
+    Public Shared Function ForgetTool() As SilaAgentTool
+        Return New SilaAgentTool With {
             .Name = "forget_fact",
             .Description = "يحذف حقيقة محفوظة من ذاكرة alronor AI بموضوعها (حين يقول المستخدم إنها لم تعد صحيحة). حقائق الشركة يحذفها المدير فقط.",
             .Schema = DorteNex.ObjectSchema(New JProperty() {
                 DorteNex.Prop("topic", "string", "موضوع الحقيقة كما حُفظ.", Nothing)},
                 New String() {"topic"}),
-            .Handler = Function(ctx As VelratoAgentToolContext, args As JObject) Task.FromResult(Forget(ctx, args))
+            .Handler = Function(ctx As SilaAgentToolContext, args As JObject) Task.FromResult(Forget(ctx, args))
         }
     End Function
 
@@ -64,18 +64,18 @@ Public NotInheritable Class VelratoAiCompanyMemory
         Return FactPrefix & If(key.Length > 60, key.Substring(0, 60), key)
     End Function
 
-    Private Shared Function Remember(ctx As VelratoAgentToolContext, args As JObject) As VelratoAgentToolResult
+    Private Shared Function Remember(ctx As SilaAgentToolContext, args As JObject) As SilaAgentToolResult
         Dim key As String = TopicKey(DorteNex.Str(args, "topic"))
         ' Whitespace is collapsed before the length check, so the 300 limit counts the
         ' collapsed text.
         Dim fact As String = Regex.Replace(DorteNex.Str(args, "fact"), "\s+", " ").Trim()
-        If key = "" OrElse fact = "" Then Return VelratoAgentToolResult.Fail("حدد topic وfact.")
+        If key = "" OrElse fact = "" Then Return SilaAgentToolResult.Fail("حدد topic وfact.")
         ' Overlong facts are cut, not rejected, and the secret check below only sees the kept
         ' part.
         If fact.Length > 300 Then fact = fact.Substring(0, 300)
         ' A case-insensitive keyword match rejects the whole fact.
         If Regex.IsMatch(fact, "(?i)(password|كلمة\s*(السر|المرور)|sk-|api[_ ]?key|token)") Then
-            Return VelratoAgentToolResult.Fail("لا تُحفظ كلمات مرور أو مفاتيح في ذاكرة المساعد.")
+            Return SilaAgentToolResult.Fail("لا تُحفظ كلمات مرور أو مفاتيح في ذاكرة المساعد.")
         End If
         ' Only GroupNo 1 writes company-wide facts (UserNo 0); everyone else writes under
         ' their own UserNo.
@@ -84,15 +84,15 @@ Public NotInheritable Class VelratoAiCompanyMemory
             VelratoAgentConversationStore.SaveCompanyPreference(ctx.Session.UserNo, key, fact),
             VelratoAgentConversationStore.SavePreference(ctx.Session.UserNo, key, fact))
         ' Every false return from the store gets this message.
-        If Not ok Then Return VelratoAgentToolResult.Fail("تعذر الحفظ الآن (جداول ذاكرة المساعد غير مثبتة في هذه القاعدة).")
+        If Not ok Then Return SilaAgentToolResult.Fail("تعذر الحفظ الآن (جداول ذاكرة المساعد غير مثبتة في هذه القاعدة).")
         ' The bracketed tail is an instruction to the model, not text for the user.
-        Return VelratoAgentToolResult.Text("حُفظت في ذاكرة " & If([shared], "الشركة (يراها كل المستخدمين)", "المستخدم (له وحده)") &
+        Return SilaAgentToolResult.Text("حُفظت في ذاكرة " & If([shared], "الشركة (يراها كل المستخدمين)", "المستخدم (له وحده)") &
             ": " & fact & " [قل للمستخدم بجملة قصيرة إنك ستتذكرها.]", 0)
     End Function
 
-    Private Shared Function Forget(ctx As VelratoAgentToolContext, args As JObject) As VelratoAgentToolResult
+    Private Shared Function Forget(ctx As SilaAgentToolContext, args As JObject) As SilaAgentToolResult
         Dim key As String = TopicKey(DorteNex.Str(args, "topic"))
-        If key = "" Then Return VelratoAgentToolResult.Fail("حدد topic.")
+        If key = "" Then Return SilaAgentToolResult.Fail("حدد topic.")
         ' The caller's own fact is always tried first; for GroupNo 1 the company fact with the
         ' same topic is removed too, so one call can clear both.
         Dim removedMine As Boolean = VelratoAgentConversationStore.RemovePreference(ctx.Session.UserNo, ctx.Session.UserNo, key)
@@ -100,13 +100,13 @@ Public NotInheritable Class VelratoAiCompanyMemory
             VelratoAgentConversationStore.RemovePreference(0, ctx.Session.UserNo, key)
         If removedMine OrElse removedShared Then
             ' Safe to strip the prefix because TopicKey always adds it to a non-empty key.
-            Return VelratoAgentToolResult.Text("حُذفت الحقيقة «" & key.Substring(FactPrefix.Length) & "» من الذاكرة.", 0)
+            Return SilaAgentToolResult.Text("حُذفت الحقيقة «" & key.Substring(FactPrefix.Length) & "» من الذاكرة.", 0)
         End If
-        Return VelratoAgentToolResult.Text("لا توجد حقيقة بهذا الموضوع.", 0)
+        Return SilaAgentToolResult.Text("لا توجد حقيقة بهذا الموضوع.", 0)
     End Function
 
     ''' <summary>قسم الذاكرة الحيّة (يُحسب عند بناء كل سياق): حقائق المستخدم وحقائق الشركة.</summary>
-    Friend Shared Function PromptSection(session As VelratoTelegramAuthSession) As String
+    Friend Shared Function PromptSection(session As SilaTelegramAuthSession) As String
         If session Is Nothing Then Return ""
         Try
             ' When the table is missing, the OBJECT_ID branch returns an empty result with the

@@ -164,7 +164,7 @@ Friend NotInheritable Class VelratoAiDocumentRegistry
     ''' سبب منع إنشاء المستند عبر الذكاء الاصطناعي (فارغ إن كان مسموحًا).
     ''' </summary>
     Public Shared Function CreateDenial(
-            ByVal session As VelratoTelegramAuthSession,
+            ByVal session As SilaTelegramAuthSession,
             ByVal kind As VelratoAiDocKind) As String
         ' An empty result means creation is allowed.
         Return Denial(session, kind, AddressOf VelratoAiAccess.Can)
@@ -172,7 +172,7 @@ Friend NotInheritable Class VelratoAiDocumentRegistry
 
     ''' <summary>بوابة القوائم: ممنوع = لا يظهر في قائمة التنفيذ.</summary>
     Friend Shared Function CreateDenialListed(
-            ByVal session As VelratoTelegramAuthSession,
+            ByVal session As SilaTelegramAuthSession,
             ByVal kind As VelratoAiDocKind) As String
         ' Runs the same checks as CreateDenial, but each permission goes through CanListed instead
         ' of Can.
@@ -180,9 +180,9 @@ Friend NotInheritable Class VelratoAiDocumentRegistry
     End Function
 
     Private Shared Function Denial(
-            ByVal session As VelratoTelegramAuthSession,
+            ByVal session As SilaTelegramAuthSession,
             ByVal kind As VelratoAiDocKind,
-            ByVal can As Func(Of VelratoTelegramAuthSession, String, Boolean)) As String
+            ByVal can As Func(Of SilaTelegramAuthSession, String, Boolean)) As String
         ' Checks run in this order and the first failure's message is returned: known kind,
         ' supported, licence, manufacturing activity for type 14, create right, then approve right
         ' for kinds posted on save.
@@ -225,7 +225,7 @@ Friend NotInheritable Class VelratoAiDocumentRegistry
 
     ''' <summary>الاعتماد فقط (بدون إنشاء).</summary>
     Public Shared Function CanApprove(
-            ByVal session As VelratoTelegramAuthSession,
+            ByVal session As SilaTelegramAuthSession,
             ByVal kind As VelratoAiDocKind) As Boolean
         ' Approving requires everything creation requires, so a user with approve but no create
         ' right gets False.

@@ -23,7 +23,7 @@ Public NotInheritable Class VelratoAiEngine
     ''' inside a callee do not flow back to the caller.
     ''' </summary>
     Private Shared ReadOnly _active As New AsyncLocal(Of Boolean)()
-    Private Shared ReadOnly _attachments As New AsyncLocal(Of IList(Of VelratoAssistantAttachmentReader.Attachment))()
+    Private Shared ReadOnly _attachments As New AsyncLocal(Of IList(Of SilaAssistantAttachmentReader.Attachment))()
     Private Shared ReadOnly _syncRoot As New Object
     Private Shared ReadOnly _webSession As New AsyncLocal(Of Guid)()
 
@@ -40,11 +40,11 @@ Public NotInheritable Class VelratoAiEngine
     ''' The caller sets this before HandleAsync. When it is Nothing, the turn runs with an empty
     ''' list.
     ''' </summary>
-    Public Shared Property TurnAttachments As IList(Of VelratoAssistantAttachmentReader.Attachment)
+    Public Shared Property TurnAttachments As IList(Of SilaAssistantAttachmentReader.Attachment)
         Get
             Return _attachments.Value
         End Get
-        Set(value As IList(Of VelratoAssistantAttachmentReader.Attachment))
+        Set(value As IList(Of SilaAssistantAttachmentReader.Attachment))
             _attachments.Value = value
         End Set
     End Property
@@ -63,7 +63,7 @@ Public NotInheritable Class VelratoAiEngine
         Return VelratoAiProviderSettings.FreeSqlDisabled
     End Function
 
-    Private Shared Function BuildBody(choice As VelratoAiRouter.Choice, system As JArray, tools As JArray, messages As JArray, lastCall As Boolean) As JObject
+    Private Shared Function BuildBody(choice As SilaAiRouter.Choice, system As JArray, tools As JArray, messages As JArray, lastCall As Boolean) As JObject
         Dim body As New JObject(
             New JProperty("model", choice.Model),
             New JProperty("max_tokens", MaxOutputTokens),
@@ -107,7 +107,7 @@ Public NotInheritable Class VelratoAiEngine
         Return msgs
     End Function
 
-    Private Shared Function BuildSystem(context As VelratoAgentToolContext, tools As IList(Of VelratoAgentTool), memory As VelratoAiMemory.Context) As JArray
+    Private Shared Function BuildSystem(context As SilaAgentToolContext, tools As IList(Of SilaAgentTool), memory As SilaAiMemory.Context) As JArray
         Dim stable As New StringBuilder()
         Dim session = context.Session
         Dim company As String = VelratoAgentCompanyContext.Lines(session)
@@ -222,13 +222,13 @@ Public NotInheritable Class VelratoAiEngine
         End Using
     End Function
 
-    Friend Shared Function BuildUserContent(userText As String, attachments As IList(Of VelratoAssistantAttachmentReader.Attachment)) As JArray
+    Friend Shared Function BuildUserContent(userText As String, attachments As IList(Of SilaAssistantAttachmentReader.Attachment)) As JArray
         Dim content As New JArray()
         ' Only the first three attachments are looked at. Empty or oversized ones still count
         ' toward the three and are skipped silently.
         For Each a In attachments.Take(3)
             If a.Content Is Nothing OrElse a.Content.Length = 0 Then Continue For
-            Select Case VelratoAssistantAttachmentReader.KindOf(a.ContentType)
+            Select Case SilaAssistantAttachmentReader.KindOf(a.ContentType)
                 Case "image"
                     ' The raw-size limits cover base64 growth of 4/3. 3,750,000 bytes becomes
                     ' 5,000,000 characters, and the 6,000,000-byte PDF limit becomes 8,000,000.
@@ -255,10 +255,10 @@ Public NotInheritable Class VelratoAiEngine
         Return content
     End Function
 
-    Private Shared Sub CollectDocuments(result As VelratoProcessResult, documents As List(Of VelratoTelegramDocumentAttachment))
+    Private Shared Sub CollectDocuments(result As SilaProcessResult, documents As List(Of SilaTelegramDocumentAttachment))
         If result Is Nothing Then Return
         If Not String.IsNullOrWhiteSpace(result.DocumentPath) Then
-            documents.Add(New VelratoTelegramDocumentAttachment With {
+            documents.Add(New SilaTelegramDocumentAttachment With {
                 .DocumentPath = result.DocumentPath,
                 .DocumentCaption = result.DocumentCaption,
                 .DocumentFileName = result.DocumentFileName,
@@ -352,7 +352,7 @@ Public NotInheritable Class VelratoAiEngine
         End Select
     End Function
 
-    Private Shared Sub RegisterUsage(r As VelratoAiClaudeClient.Result, quota As VelratoAiQuotaDecision, logContext As VelratoAiLogContext, question As String)
+    Private Shared Sub RegisterUsage(r As VelratoAiClaudeClient.Result, quota As VelratoAiQuotaDecision, logContext As SilaAiLogContext, question As String)
         ' A call that reports no tokens at all is not recorded.
         If r.InputTokens + r.OutputTokens + r.CacheReadTokens + r.CacheWriteTokens <= 0 Then Return
         Try
@@ -378,14 +378,14 @@ Public NotInheritable Class VelratoAiEngine
 
     Friend NotInheritable Class PartialWriter
 
-        Private ReadOnly _ledger As VelratoAgentCommitments
+        Private ReadOnly _ledger As SilaAgentCommitments
         Private ReadOnly _text As New StringBuilder()
         Private ReadOnly _lock As New Object()
         Private _lastWrite As Date = Date.MinValue
         Private _lastLength As Integer
         Private _announced As Boolean
 
-        Public Sub New(ledger As VelratoAgentCommitments)
+        Public Sub New(ledger As SilaAgentCommitments)
             _ledger = ledger
         End Sub
 
@@ -452,7 +452,7 @@ Public NotInheritable Class VelratoAiEngine
         End Function
     End Class
 
-    Public Shared Async Function HandleAsync(chatId As Long, userText As String, resourceUse As VelratoAiResourceUse, logContext As VelratoAiLogContext) As Task(Of VelratoProcessResult)
+    Public Shared Async Function HandleAsync(chatId As Long, userText As String, resourceUse As SilaAiResourceUse, logContext As SilaAiLogContext) As Task(Of SilaProcessResult)
         ' The previous flag is restored rather than set to False. A nested call, such as an
         ' agent_choice button re-entering here, then does not clear the outer call's state.
         Dim previous = _active.Value
@@ -464,13 +464,13 @@ Public NotInheritable Class VelratoAiEngine
         End Try
     End Function
 
-    Private Shared Async Function RunTurnAsync(chatId As Long, userText As String, resourceUse As VelratoAiResourceUse, logContext As VelratoAiLogContext) As Task(Of VelratoProcessResult)
-        Dim session As VelratoTelegramAuthSession = Nothing
+    Private Shared Async Function RunTurnAsync(chatId As Long, userText As String, resourceUse As SilaAiResourceUse, logContext As SilaAiLogContext) As Task(Of SilaProcessResult)
+        Dim session As SilaTelegramAuthSession = Nothing
         If Not VelratoTelegramAuthService.TryGetAuthenticatedSession(chatId, session, logContext) OrElse session Is Nothing Then
-            Return VelratoProcessResult.CreateFailure("يجب تسجيل الدخول أولاً.", "")
+            Return SilaProcessResult.CreateFailure("يجب تسجيل الدخول أولاً.", "")
         End If
         If VelratoAiCapabilities.IsQuestionMark(userText) Then
-            Return VelratoAiCapabilities.AnswerQuestionMark(New VelratoAgentToolContext With {
+            Return VelratoAiCapabilities.AnswerQuestionMark(New SilaAgentToolContext With {
                 .ChatId = chatId,
                 .Session = session,
                 .LogContext = logContext,
@@ -478,7 +478,7 @@ Public NotInheritable Class VelratoAiEngine
                 .UserText = userText
             }, VelratoAssistantGateway.ScreenContextForModel)
         End If
-        Dim commandResult As VelratoProcessResult = Nothing
+        Dim commandResult As SilaProcessResult = Nothing
         If VelratoAgentRuntime.TryHandleCommand(chatId, userText, logContext, commandResult) Then Return commandResult
 
         Dim sw = Stopwatch.StartNew()
@@ -489,10 +489,10 @@ Public NotInheritable Class VelratoAiEngine
         Dim requestId = If(logContext Is Nothing, "", logContext.RequestId)
         ' An ambient ledger is reused when one exists. Otherwise this turn gets a private one
         ' whose progress goes nowhere.
-        Dim ledger = If(VelratoAgentCommitments.Current, New VelratoAgentCommitments())
+        Dim ledger = If(SilaAgentCommitments.Current, New SilaAgentCommitments())
         ledger.Progress("يفهم السؤال…")
 
-        Dim context = New VelratoAgentToolContext With
+        Dim context = New SilaAgentToolContext With
         {
             .ChatId = chatId,
             .Session = session,
@@ -500,14 +500,14 @@ Public NotInheritable Class VelratoAiEngine
             .ResourceUse = resourceUse,
             .UserText = userText
         }
-        Dim attachments As IList(Of VelratoAssistantAttachmentReader.Attachment) = If(TurnAttachments, New List(Of VelratoAssistantAttachmentReader.Attachment)())
+        Dim attachments As IList(Of SilaAssistantAttachmentReader.Attachment) = If(TurnAttachments, New List(Of SilaAssistantAttachmentReader.Attachment)())
 
-        Dim memory = VelratoAiMemory.Load(chatId, session)
+        Dim memory = SilaAiMemory.Load(chatId, session)
         mark("memory")
 
         ' Routing starts early and is awaited only after the system prompt is built, so the two
         ' overlap.
-        Dim choiceTask = VelratoAiRouter.PickAsync(userText, attachments.Count > 0, memory.Messages.Count > 0)
+        Dim choiceTask = SilaAiRouter.PickAsync(userText, attachments.Count > 0, memory.Messages.Count > 0)
 
         Dim allowedTools = VelratoAiTools.ForContext(context)
         Dim tools As New JArray(allowedTools.Select(Function(t) VelratoAiTools.ToClaude(t)).ToArray())
@@ -542,12 +542,12 @@ Public NotInheritable Class VelratoAiEngine
         messages.Add(New JObject(New JProperty("role", "user"), New JProperty("content", BuildUserContent(userText, attachments))))
 
         Dim partialWriter = New PartialWriter(ledger)
-        Dim toolCalls As New List(Of VelratoAiToolCall)(), documents As New List(Of VelratoTelegramDocumentAttachment)()
+        Dim toolCalls As New List(Of VelratoAiToolCall)(), documents As New List(Of SilaTelegramDocumentAttachment)()
         Dim seenCalls As New HashSet(Of String)(StringComparer.Ordinal)
         Dim inTokens As Long = 0, outTokens As Long = 0, cost As Decimal = 0
         Dim representation = "", sqlText = ""
         Dim retried = False, failClosed = False
-        Dim failure As VelratoProcessResult = Nothing
+        Dim failure As SilaProcessResult = Nothing
         ' The rounds add 2 to the provider's tool-call limit. For example, MaxToolCalls 6 gives 8
         ' rounds, and round 8 is text-only.
         Dim toolRounds = VelratoAiProviderSettings.MaxToolCalls + 2
@@ -639,7 +639,7 @@ Public NotInheritable Class VelratoAiEngine
                                 retried = True
                                 partialWriter.Clear()
                                 messages.Add(assistant)
-                                messages.Add(UserNote(VelratoAgentCommitments.ReminderText(validation)))
+                                messages.Add(UserNote(SilaAgentCommitments.ReminderText(validation)))
                                 Continue For
                             End If
                             reply = ledger.FailClosedReply(validation)
@@ -660,13 +660,13 @@ Public NotInheritable Class VelratoAiEngine
                     Dim args = If(input Is Nothing, "{}", input.ToString(Formatting.None))
                     Dim toolCall = New VelratoAiToolCall With {.Id = use.Value(Of String)("id"), .Name = toolName, .ArgumentsJson = args}
                     toolCalls.Add(toolCall)
-                    ledger.Progress(VelratoAgentCommitments.ProgressLabelFor(toolName, args))
+                    ledger.Progress(SilaAgentCommitments.ProgressLabelFor(toolName, args))
 
-                    Dim toolResult As VelratoAgentToolResult
+                    Dim toolResult As SilaAgentToolResult
                     If use.Value(Of Boolean?)("_invalid_input").GetValueOrDefault(False) OrElse input Is Nothing Then
-                        toolResult = VelratoAgentToolResult.Fail("وسائط الأداة غير مكتملة أو ليست JSON صالحًا. أعد الاستدعاء بوسائط صحيحة.")
+                        toolResult = SilaAgentToolResult.Fail("وسائط الأداة غير مكتملة أو ليست JSON صالحًا. أعد الاستدعاء بوسائط صحيحة.")
                     ElseIf Not seenCalls.Add(toolName.ToLowerInvariant() & "|" & Regex.Replace(args, "\s+", "")) Then
-                        toolResult = VelratoAgentToolResult.Fail("استدعيت هذه الأداة بالوسائط نفسها في هذا الدور؛ استعمل نتيجتها السابقة أعلاه.")
+                        toolResult = SilaAgentToolResult.Fail("استدعيت هذه الأداة بالوسائط نفسها في هذا الدور؛ استعمل نتيجتها السابقة أعلاه.")
                     Else
                         toolResult = Await ExecuteToolAsync(toolName, input, allowedTools, context).ConfigureAwait(False)
                     End If
@@ -720,7 +720,7 @@ Public NotInheritable Class VelratoAiEngine
         Dim facts = ledger.Facts.Select(Function(f) f.Compact).ToList()
 
         If failure IsNot Nothing Then
-            VelratoAiMemory.SaveTurn(chatId, session, memory, userText, toolCalls, facts, delta, VelratoAgentRuntime.PlainTextKeepingLines(If(failure.MessageText, "")), requestId, inTokens, outTokens, cost, sw.ElapsedMilliseconds, "silaai_pick", modelName)
+            SilaAiMemory.SaveTurn(chatId, session, memory, userText, toolCalls, facts, delta, VelratoAgentRuntime.PlainTextKeepingLines(If(failure.MessageText, "")), requestId, inTokens, outTokens, cost, sw.ElapsedMilliseconds, "silaai_pick", modelName)
             failure.ModelName = modelName
             WriteTurnEnd(requestId, toolCalls.Count, inTokens, outTokens, cost, sw.ElapsedMilliseconds, "pick", modelName, String.Join(",", stages))
             Return failure
@@ -732,20 +732,20 @@ Public NotInheritable Class VelratoAiEngine
             representation = If(documents.Count > 0, "جهزت لك الملف المطلوب.", "توقفت قبل إكمال التحليل لأن الطلب احتاج خطوات كثيرة. اكتب «تابع» لأكمل، أو اسأل بشكل أدق.")
         End If
 
-        Dim result As VelratoProcessResult
+        Dim result As SilaProcessResult
         ' A single file that is not a native report is returned directly. Anything else goes out
         ' as a batch.
         If documents.Count = 1 AndAlso Not documents(0).NativeVelratoReport Then
             Dim document = documents(0)
-            result = VelratoProcessResult.CreateSuccess(representation, sqlText, 0, "silaai_answer", document.DocumentPath, document.DocumentCaption, document.DocumentFileName, document.DocumentMimeType)
+            result = SilaProcessResult.CreateSuccess(representation, sqlText, 0, "silaai_answer", document.DocumentPath, document.DocumentCaption, document.DocumentFileName, document.DocumentMimeType)
         ElseIf documents.Count > 0 Then
-            result = VelratoProcessResult.CreateDocumentBatch(representation, documents, sqlText, 0, "silaai_answer")
+            result = SilaProcessResult.CreateDocumentBatch(representation, documents, sqlText, 0, "silaai_answer")
         Else
-            result = VelratoProcessResult.CreateSuccess(representation, sqlText, 0, "silaai_answer", "", "", "", "application/pdf")
+            result = SilaProcessResult.CreateSuccess(representation, sqlText, 0, "silaai_answer", "", "", "", "application/pdf")
         End If
 
         result.ModelName = modelName
-        VelratoAiMemory.SaveTurn(chatId, session, memory, userText, toolCalls, facts, delta, representation, requestId, inTokens, outTokens, cost, sw.ElapsedMilliseconds, If(failClosed, "silaai_fail_closed", "silaai_answer"), modelName)
+        SilaAiMemory.SaveTurn(chatId, session, memory, userText, toolCalls, facts, delta, representation, requestId, inTokens, outTokens, cost, sw.ElapsedMilliseconds, If(failClosed, "silaai_fail_closed", "silaai_answer"), modelName)
         ' The summary is refreshed only after a normal or fail-closed answer, never on the
         ' button-pick path.
         Await RefreshSummaryIfNeededAsync(memory, quota, logContext).ConfigureAwait(False)
@@ -754,51 +754,51 @@ Public NotInheritable Class VelratoAiEngine
         Return result
     End Function
 
-    Public Shared Async Function HandleActionAsync(chatId As Long, data As String, label As String, resourceUse As VelratoAiResourceUse, logContext As VelratoAiLogContext) As Task(Of VelratoProcessResult)
+    Public Shared Async Function HandleActionAsync(chatId As Long, data As String, label As String, resourceUse As SilaAiResourceUse, logContext As SilaAiLogContext) As Task(Of SilaProcessResult)
         Dim action = If(data, "").Trim()
         ' Choice buttons start a full new turn with the chosen text. This happens before the flag
         ' is set here, because HandleAsync manages the flag itself.
         If action.StartsWith("agent_choice|", StringComparison.Ordinal) Then
             Dim choiceText = action.Substring("agent_choice|".Length).Trim()
-            If choiceText = "" Then Return VelratoProcessResult.CreateFailure("الخيار غير صالح.", "")
+            If choiceText = "" Then Return SilaProcessResult.CreateFailure("الخيار غير صالح.", "")
             Return Await HandleAsync(chatId, choiceText, resourceUse, logContext).ConfigureAwait(False)
         End If
 
         Dim previous = _active.Value
         _active.Value = True
         Try
-            Dim session As VelratoTelegramAuthSession = Nothing
+            Dim session As SilaTelegramAuthSession = Nothing
             If Not VelratoTelegramAuthService.TryGetAuthenticatedSession(chatId, session, logContext) OrElse session Is Nothing Then
-                Return VelratoProcessResult.CreateFailure("يجب تسجيل الدخول أولاً.", "")
+                Return SilaProcessResult.CreateFailure("يجب تسجيل الدخول أولاً.", "")
             End If
 
             If VelratoAiDocumentTools.IsDocumentAction(action) Then
-                Dim documentLedger = If(VelratoAgentCommitments.Current, New VelratoAgentCommitments())
+                Dim documentLedger = If(SilaAgentCommitments.Current, New SilaAgentCommitments())
                 documentLedger.Progress("يحفظ المستندات…")
                 Dim documentWatch = Stopwatch.StartNew()
                 Dim documentLabel = If(String.IsNullOrWhiteSpace(label), action, label.Trim())
                 Dim documentResult = VelratoAiDocumentTools.HandleAction(chatId, session, action)
                 Dim documentFact = documentLedger.RecordAction(action, documentLabel, documentResult)
-                Dim documentMemory = VelratoAiMemory.Load(chatId, session)
+                Dim documentMemory = SilaAiMemory.Load(chatId, session)
                 Dim documentCall = New VelratoAiToolCall With {
                     .Id = "action_1",
                     .Name = "button_action",
                     .ArgumentsJson = New JObject(New JProperty("button", documentLabel)).ToString(Formatting.None)}
-                VelratoAiMemory.SaveTurn(chatId, session, documentMemory, "اخترت: «" & documentLabel & "»", New List(Of VelratoAiToolCall) From {documentCall}, New List(Of String) From {documentFact.Compact}, Nothing, VelratoAgentRuntime.PlainTextKeepingLines(If(documentResult.MessageText, "")), If(logContext Is Nothing, "", logContext.RequestId), 0, 0, 0D, documentWatch.ElapsedMilliseconds, "silaai_action_" & documentFact.State, "")
+                SilaAiMemory.SaveTurn(chatId, session, documentMemory, "اخترت: «" & documentLabel & "»", New List(Of VelratoAiToolCall) From {documentCall}, New List(Of String) From {documentFact.Compact}, Nothing, VelratoAgentRuntime.PlainTextKeepingLines(If(documentResult.MessageText, "")), If(logContext Is Nothing, "", logContext.RequestId), 0, 0, 0D, documentWatch.ElapsedMilliseconds, "silaai_action_" & documentFact.State, "")
                 Return documentResult
             End If
 
             ' An empty action and posting actions are refused before any handler runs.
             If action = "" OrElse VelratoAssistantGateway.IsPostingAction(action) Then
-                Return VelratoProcessResult.CreateFailure("الاعتماد والترحيل يتمّان من شاشات سيلا. ما تحفظه هنا يُحفظ معلّقًا.", "")
+                Return SilaProcessResult.CreateFailure("الاعتماد والترحيل يتمّان من شاشات سيلا. ما تحفظه هنا يُحفظ معلّقًا.", "")
             End If
 
             Dim shown = If(String.IsNullOrWhiteSpace(label), action, label.Trim())
-            Dim ledger = If(VelratoAgentCommitments.Current, New VelratoAgentCommitments())
+            Dim ledger = If(SilaAgentCommitments.Current, New SilaAgentCommitments())
             ledger.Progress("ينفّذ «" & DorteNex.Truncate(shown, 40) & "»…")
             Dim sw = Stopwatch.StartNew()
 
-            Dim result As VelratoProcessResult
+            Dim result As SilaProcessResult
             If VelratoAiDocumentSender.IsSendAction(action) Then
                 result = VelratoAiDocumentSender.HandleAction(chatId, session, action, logContext)
             ElseIf VelratoAiCollection.IsAction(action) Then
@@ -806,44 +806,44 @@ Public NotInheritable Class VelratoAiEngine
             ElseIf VelratoAiWorkOrders.IsAction(action) Then
                 result = VelratoAiWorkOrders.HandleAction(chatId, session, action)
             Else
-                Dim captured = Await VelratoAgentDataCapture.RunAsync(Of VelratoProcessResult)(
-                    Function() VelratoAgentRuntime.RunLegacyAsync(Of VelratoProcessResult)(
+                Dim captured = Await VelratoAgentDataCapture.RunAsync(Of SilaProcessResult)(
+                    Function() VelratoAgentRuntime.RunLegacyAsync(Of SilaProcessResult)(
                         Function() VelratoAiOrchestrator.ProcessCallbackSelection(chatId, action, resourceUse))).ConfigureAwait(False)
                 ' A legacy handler that returns nothing becomes a generic failure, so RecordAction
                 ' always gets a result.
-                result = If(captured.Item1, VelratoProcessResult.CreateFailure("تعذر تنفيذ الزر.", ""))
+                result = If(captured.Item1, SilaProcessResult.CreateFailure("تعذر تنفيذ الزر.", ""))
             End If
 
             Dim fact = ledger.RecordAction(action, shown, result)
             Dim reply = VelratoAgentRuntime.PlainTextKeepingLines(If(result.MessageText, ""))
-            Dim turnMemory = VelratoAiMemory.Load(chatId, session)
+            Dim turnMemory = SilaAiMemory.Load(chatId, session)
             Dim buttonCall = New VelratoAiToolCall With {
                 .Id = "action_1",
                 .Name = "button_action",
                 .ArgumentsJson = New JObject(New JProperty("button", shown)).ToString(Formatting.None)}
-            VelratoAiMemory.SaveTurn(chatId, session, turnMemory, "اخترت: «" & shown & "»", New List(Of VelratoAiToolCall) From {buttonCall}, New List(Of String) From {fact.Compact}, Nothing, reply, If(logContext Is Nothing, "", logContext.RequestId), 0, 0, 0D, sw.ElapsedMilliseconds, "silaai_action_" & fact.State, "")
+            SilaAiMemory.SaveTurn(chatId, session, turnMemory, "اخترت: «" & shown & "»", New List(Of VelratoAiToolCall) From {buttonCall}, New List(Of String) From {fact.Compact}, Nothing, reply, If(logContext Is Nothing, "", logContext.RequestId), 0, 0, 0D, sw.ElapsedMilliseconds, "silaai_action_" & fact.State, "")
             Return result
         Finally
             _active.Value = previous
         End Try
     End Function
 
-    Private Shared Async Function ExecuteToolAsync(name As String, input As JObject, allowed As List(Of VelratoAgentTool), context As VelratoAgentToolContext) As Task(Of VelratoAgentToolResult)
+    Private Shared Async Function ExecuteToolAsync(name As String, input As JObject, allowed As List(Of SilaAgentTool), context As SilaAgentToolContext) As Task(Of SilaAgentToolResult)
         ' Only tools allowed for this user can run. The name match ignores case.
-        Dim tool As VelratoAgentTool = allowed.FirstOrDefault(Function(t) String.Equals(t.Name, name, StringComparison.OrdinalIgnoreCase))
+        Dim tool As SilaAgentTool = allowed.FirstOrDefault(Function(t) String.Equals(t.Name, name, StringComparison.OrdinalIgnoreCase))
         If tool Is Nothing Then
-            Return VelratoAgentToolResult.Fail("الأداة «" & name & "» غير متاحة لهذا المستخدم. لا تحاول استعمالها مرة أخرى.")
+            Return SilaAgentToolResult.Fail("الأداة «" & name & "» غير متاحة لهذا المستخدم. لا تحاول استعمالها مرة أخرى.")
         End If
         Dim duration = Stopwatch.StartNew()
-        Dim result As VelratoAgentToolResult
+        Dim result As SilaAgentToolResult
         Try
             result = Await tool.Handler.Invoke(context, input).ConfigureAwait(False)
-            If result Is Nothing Then result = VelratoAgentToolResult.Fail("لم ترجع الأداة نتيجة.")
+            If result Is Nothing Then result = SilaAgentToolResult.Fail("لم ترجع الأداة نتيجة.")
         Catch ex As VelratoAiQuotaException
             Throw
         Catch ex As Exception
             VelratoAiRuntimeLogger.WriteFailure(context.LogContext, "silaai_tool:" & tool.Name, ex)
-            result = VelratoAgentToolResult.Fail("حدث خطأ أثناء تنفيذ الأداة: " & DorteNex.Truncate(ex.Message, 300))
+            result = SilaAgentToolResult.Fail("حدث خطأ أثناء تنفيذ الأداة: " & DorteNex.Truncate(ex.Message, 300))
         End Try
         WriteEvent("SILAAI_TOOL_CALL", New Dictionary(Of String, Object) From {
             {"request_id", If(context.LogContext Is Nothing, "", context.LogContext.RequestId)},
@@ -857,7 +857,7 @@ Public NotInheritable Class VelratoAiEngine
         Return result
     End Function
 
-    Private Shared Async Function RefreshSummaryIfNeededAsync(memory As VelratoAiMemory.Context, quota As VelratoAiQuotaDecision, logContext As VelratoAiLogContext) As Task
+    Private Shared Async Function RefreshSummaryIfNeededAsync(memory As SilaAiMemory.Context, quota As VelratoAiQuotaDecision, logContext As SilaAiLogContext) As Task
         If Not VelratoAgentConversationStore.NeedsSummary(memory.Prompt) Then Return
         Try
             Dim text As New StringBuilder()
@@ -866,7 +866,7 @@ Public NotInheritable Class VelratoAiEngine
             End If
             For Each item In memory.Prompt.Messages
                 ' Each earlier message is cut to 400 characters before summarizing.
-                text.AppendLine(If(item.Role = VelratoAiChatRole.User, "المستخدم: ", "المساعد: ") & DorteNex.Truncate(item.Text, 400))
+                text.AppendLine(If(item.Role = SilaAiChatRole.User, "المستخدم: ", "المساعد: ") & DorteNex.Truncate(item.Text, 400))
             Next
             Dim body = New JObject(
                 New JProperty("model", "claude-haiku-5-5"),

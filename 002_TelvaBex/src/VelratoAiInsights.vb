@@ -23,8 +23,8 @@ Public NotInheritable Class VelratoAiInsights
     Private Sub New()
     End Sub
 
-    Public Shared Function Tool() As VelratoAgentTool
-        Dim agentTool As New VelratoAgentTool() With {
+    Public Shared Function Tool() As SilaAgentTool
+        Dim agentTool As New SilaAgentTool() With {
             .Name = "similar_documents",
             .Description = "يبحث عن مستندات مشابهة لمستند أو مبلغ: الطرف نفسه والمبلغ نفسه في أيام " &
                 "قريبة (تكرار محتمل، أو إيصال دفع يقابل قبضًا). استعملها حين يسأل المستخدم عن " &
@@ -47,7 +47,7 @@ Public NotInheritable Class VelratoAiInsights
         Return agentTool
     End Function
 
-    Private Shared Function Run(ctx As VelratoAgentToolContext, args As JObject) As VelratoAgentToolResult
+    Private Shared Function Run(ctx As SilaAgentToolContext, args As JObject) As SilaAgentToolResult
         Dim kind As String = DorteNex.Str(args, "document").ToLowerInvariant()
         Dim account As Long = DorteNex.Int(args, "account_id", 0)
         Dim amount As Decimal = VelratoAiTools.DecimalArg(args, "amount")
@@ -68,7 +68,7 @@ Public NotInheritable Class VelratoAiInsights
         Dim no As String = DorteNex.Str(args, "document_no")
         If no <> "" Then
             Dim origin As Similar = FindOrigin(ctx, kind, no)
-            If origin Is Nothing Then Return VelratoAgentToolResult.Fail(
+            If origin Is Nothing Then Return SilaAgentToolResult.Fail(
                 "لم أجد المستند رقم " & no & " في دفاترك. حدد النوع أو أعطِ الحساب والمبلغ.")
             ' A found origin overrides the given date and amount. A positive account_id given
             ' by the caller is kept over the origin's party.
@@ -80,17 +80,17 @@ Public NotInheritable Class VelratoAiInsights
             If kind = "any" OrElse kind = "" Then kind = origin.Kind
         End If
         ' Zero or negative amounts are rejected, so credit-side negatives are never searched.
-        If account <= 0 OrElse amount <= 0 Then Return VelratoAgentToolResult.Fail("أعطِ رقم المستند، أو الحساب والمبلغ.")
+        If account <= 0 OrElse amount <= 0 Then Return SilaAgentToolResult.Fail("أعطِ رقم المستند، أو الحساب والمبلغ.")
 
         Dim found As List(Of Similar) = Find(ctx, account, amount, onDate, days).
             Where(Function(s) s.DocId <> excludeDoc OrElse s.SheetId <> excludeSheet).ToList()
         If found.Count = 0 Then
-            Return VelratoAgentToolResult.Text("لا يوجد مستند مشابه (الطرف نفسه والمبلغ " & Money(amount) &
+            Return SilaAgentToolResult.Text("لا يوجد مستند مشابه (الطرف نفسه والمبلغ " & Money(amount) &
                 ") بين " & onDate.AddDays(-days).ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) &
                 " و" & onDate.AddDays(days).ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) & " في دفاترك.", 0)
         End If
         ' The second argument passes the number of matches along with the text.
-        Return VelratoAgentToolResult.Text(Describe(found,
+        Return SilaAgentToolResult.Text(Describe(found,
             "مستندات مشابهة (الطرف نفسه والمبلغ نفسه تقريبًا) خلال " & days.ToString(CultureInfo.InvariantCulture) &
             " أيام حول " & onDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture) & ":") &
             vbLf & "[اذكرها للمستخدم بأرقامها وتواريخها، وقل إن الأمر يحتاج مراجعته: قد تكون " &
@@ -101,7 +101,7 @@ Public NotInheritable Class VelratoAiInsights
     ''' تحذير «مستندات مشابهة» للمساعد عند تجهيز مسودة تسجيل: يعيد سطرًا
     ''' بالمشابه، أو نصًا فارغًا. لا يؤثر أبدًا في التجهيز.
     ''' </summary>
-    Friend Shared Function DraftWarning(ctx As VelratoAgentToolContext, account As Long, amount As Decimal) As String
+    Friend Shared Function DraftWarning(ctx As SilaAgentToolContext, account As Long, amount As Decimal) As String
         ' Any failure yields an empty string, so a lookup error never blocks preparing the
         ' draft.
         Try
@@ -122,7 +122,7 @@ Public NotInheritable Class VelratoAiInsights
 
     ''' <summary>يجد المستندات التي تخص الطرف نفسه والمبلغ نفسه (تساهل 0.5%، وأدناه
     ''' 0.001) خلال أيام قريبة من تاريخ المرجع — مع مراعاة الدفاتر المسموحة.</summary>
-    Friend Shared Function Find(ctx As VelratoAgentToolContext, account As Long,
+    Friend Shared Function Find(ctx As SilaAgentToolContext, account As Long,
                                 amount As Decimal, onDate As Date, days As Integer) As List(Of Similar)
         ' The tolerance is 0.5% of the amount rounded to three places, with a floor of 0.001.
         ' For example, 1,000 gives ±5, and any amount below 0.2 falls back to ±0.001.
@@ -188,7 +188,7 @@ Public NotInheritable Class VelratoAiInsights
 
     ''' <summary>يجد المستند الأصلي برقمه الظاهر (القبض والدفع والفواتير فقط، بالدفاتر
     ''' المسموحة) — ليصلح على مستند موجود بدل إدخال الحساب والمبلغ.</summary>
-    Private Shared Function FindOrigin(ctx As VelratoAgentToolContext, kind As String, number As String) As Similar
+    Private Shared Function FindOrigin(ctx As SilaAgentToolContext, kind As String, number As String) As Similar
         Dim wantReceipt As Boolean = (kind = "receipt" OrElse kind = "payment" OrElse kind = "any" OrElse kind = "")
         Dim wantInvoice As Boolean = (kind = "invoice" OrElse kind = "any" OrElse kind = "")
         Dim queries As New List(Of String)()

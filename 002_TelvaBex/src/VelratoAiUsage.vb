@@ -15,27 +15,27 @@ Public NotInheritable Class VelratoAiUsage
     Private Sub New()
     End Sub
 
-    Public Shared Function Tool() As VelratoAgentTool
-        Return New VelratoAgentTool With {
+    Public Shared Function Tool() As SilaAgentTool
+        Return New SilaAgentTool With {
             .Name = "my_ai_usage",
             .Description = "يعرض استهلاك شركة المستخدم من alronor AI: المستوى (أساسي/بلس/برو)، وما استُهلك من حد الساعات الخمس والأسبوع والشهر، ومتى يتجدد كل حد. استعملها حين يسأل «كم استهلكت؟» أو «كم بقي من alronor AI؟» أو «متى يتجدد الحد؟». لا تقدّر الاستهلاك من عندك.",
             .Schema = DorteNex.ObjectSchema(New JProperty() {}, New String() {}),
-            .Handler = Function(ctx As VelratoAgentToolContext, args As JObject) Task.FromResult(Run())
+            .Handler = Function(ctx As SilaAgentToolContext, args As JObject) Task.FromResult(Run())
         }
     End Function
 
-    Private Shared Function Run() As VelratoAgentToolResult
+    Private Shared Function Run() As SilaAgentToolResult
         Dim usage As JObject = VelratoAiClaudeClient.ReadUsage()
         If usage Is Nothing Then
             ' A missing usage reading together with a direct, non-gateway route means the
             ' company bills its own key, so there is no tier quota to report.
             If VelratoAiClaudeClient.ResolveRoute() IsNot Nothing AndAlso Not VelratoAiClaudeClient.ResolveRoute().ViaGateway Then
-                Return VelratoAgentToolResult.Text("هذه الشركة تستعمل مفتاح Claude خاصًا بها في إعدادات alronor AI، فلا حصة من alronor عليها؛ استهلاكها في حساب Claude الخاص بها.", 0)
+                Return SilaAgentToolResult.Text("هذه الشركة تستعمل مفتاح Claude خاصًا بها في إعدادات alronor AI، فلا حصة من alronor عليها؛ استهلاكها في حساب Claude الخاص بها.", 0)
             End If
             ' Also reached when no route resolves at all.
-            Return VelratoAgentToolResult.Fail("تعذر قراءة الاستهلاك من خدمة alronor الآن. أعد السؤال بعد قليل.")
+            Return SilaAgentToolResult.Fail("تعذر قراءة الاستهلاك من خدمة alronor الآن. أعد السؤال بعد قليل.")
         End If
-        Return VelratoAgentToolResult.Text(UsageText(usage), 0)
+        Return SilaAgentToolResult.Text(UsageText(usage), 0)
     End Function
 
     ''' <summary>نص عربي مهذّب لاستهلاك الشركة، يُعاد إلى النموذج ليعرضه للمستخدم.</summary>

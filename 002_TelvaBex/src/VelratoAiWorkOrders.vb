@@ -25,8 +25,8 @@ Public NotInheritable Class VelratoAiWorkOrders
     Private Sub New()
     End Sub
 
-    Public Shared Function Tool() As VelratoAgentTool
-        Return New VelratoAgentTool() With {
+    Public Shared Function Tool() As SilaAgentTool
+        Return New SilaAgentTool() With {
             .Name = "open_work_order",
             .Description = "يفتح أمر عمل «معلّقًا» كما في شاشة «أوامر العمل»: صناعي (منتج وكمية) أو خدمي " &
                 "(اسم ووصف العمل، والعميل اختياري). يعرض بطاقة بزر «فتح أمر العمل»؛ لا يُحفظ شيء قبل الضغط. " &
@@ -60,10 +60,10 @@ Public NotInheritable Class VelratoAiWorkOrders
         End Try
     End Function
 
-    Private Shared Function Prepare(ctx As VelratoAgentToolContext, args As JObject) As VelratoAgentToolResult
+    Private Shared Function Prepare(ctx As SilaAgentToolContext, args As JObject) As SilaAgentToolResult
         Dim type = DorteNex.Str(args, "type").ToLowerInvariant()
         If type <> "industrial" AndAlso type <> "service" Then
-            Return VelratoAgentToolResult.Fail("type يجب أن يكون industrial أو service.")
+            Return SilaAgentToolResult.Fail("type يجب أن يكون industrial أو service.")
         End If
         Dim order As New JObject() From {{"kind", "work_order"}, {"type", type}}
         ' Name and description are trimmed and then truncated to 200 and 500 characters.
@@ -76,7 +76,7 @@ Public NotInheritable Class VelratoAiWorkOrders
             Dim itemId = DorteNex.Int(args, "item_id", 0L)
             Dim quantity = VelratoAiTools.DecimalArg(args, "quantity")
             If itemId <= 0 OrElse quantity <= 0D Then
-                Return VelratoAgentToolResult.Fail("الأمر الصناعي يحتاج المنتج (item_id) والكمية.")
+                Return SilaAgentToolResult.Fail("الأمر الصناعي يحتاج المنتج (item_id) والكمية.")
             End If
             Dim unitId = DorteNex.Int(args, "unit_id", 0L)
             ' Deleted items, items whose ItemType is '1' and units with a non-positive factor
@@ -94,7 +94,7 @@ Public NotInheritable Class VelratoAiWorkOrders
                 Nothing)
             ' TOP(1) yields at most one row, so only an empty result fails here.
             If iRows.Rows.Count <> 1 Then
-                Return VelratoAgentToolResult.Fail("المنتج أو وحدته غير صالحة (صنف غير خدمة، find_item).")
+                Return SilaAgentToolResult.Fail("المنتج أو وحدته غير صالحة (صنف غير خدمة، find_item).")
             End If
             order("item_id") = itemId
             order("quantity") = quantity
@@ -113,7 +113,7 @@ Public NotInheritable Class VelratoAiWorkOrders
                     New SqlParameter() {New SqlParameter("@a", SqlDbType.BigInt) With {.Value = cust}}, Nothing)
                 ' Deleted accounts (Del = 1) are rejected.
                 If cRows.Rows.Count <> 1 Then
-                    Return VelratoAgentToolResult.Fail("حساب العميل غير موجود (find_account).")
+                    Return SilaAgentToolResult.Fail("حساب العميل غير موجود (find_account).")
                 End If
                 order("customer_id") = cust
                 order("customer_name") = Convert.ToString(cRows.Rows(0)("N"), Globalization.CultureInfo.InvariantCulture).Trim()
@@ -134,7 +134,7 @@ Public NotInheritable Class VelratoAiWorkOrders
         ' The same cost-centre check runs again in HandleAction at confirmation, because
         ' settings or permissions can change after the card is shown.
         Dim probCc = CostCenterProblem(ctx.Session, costCenter)
-        If probCc <> "" Then Return VelratoAgentToolResult.Fail(probCc)
+        If probCc <> "" Then Return SilaAgentToolResult.Fail(probCc)
         If costCenter > 0L Then order("cost_center_id") = costCenter
 
         Dim replaceId As Guid
@@ -167,14 +167,14 @@ Public NotInheritable Class VelratoAiWorkOrders
         ' The "N" format gives 32 hex digits without hyphens. "silaai_wo:cancel:" plus the id
         ' is 49 bytes, within Telegram's 64-byte callback_data limit.
         Dim idStr = entry.DraftId.ToString("N")
-        Dim card = VelratoProcessResult.CreateSuccess(sb.ToString().Trim(), "", 1, "silaai_work_order_draft", "", "", "", "application/pdf")
+        Dim card = SilaProcessResult.CreateSuccess(sb.ToString().Trim(), "", 1, "silaai_work_order_draft", "", "", "", "application/pdf")
         card.ReplyMarkup = New InlineKeyboardMarkup(New InlineKeyboardButton()() {
             New InlineKeyboardButton() {
                 InlineKeyboardButton.WithCallbackData("فتح أمر العمل", ActionPrefix & "open:" & idStr),
                 InlineKeyboardButton.WithCallbackData("إلغاء", ActionPrefix & "cancel:" & idStr)}})
         ' Nothing is saved here. The card is returned to the user, and the order is written
         ' only when the open button is pressed.
-        Return New VelratoAgentToolResult() With {
+        Return New SilaAgentToolResult() With {
             .Succeeded = True,
             .StopLoop = True,
             .UserFacing = card,
@@ -185,7 +185,7 @@ Public NotInheritable Class VelratoAiWorkOrders
     End Function
 
     ' يطابق GarmetraAmalFatrach: مركز التكلفة يلزم فقط إذا ألزمته الإعدادات.
-    Private Shared Function CostCenterProblem(session As VelratoTelegramAuthSession, costCenter As Long) As String
+    Private Shared Function CostCenterProblem(session As SilaTelegramAuthSession, costCenter As Long) As String
         ' When a cost centre is given, only its existence is checked and the company setting
         ' is not read. The count must be exactly 1.
         If costCenter > 0L Then
@@ -216,39 +216,39 @@ Public NotInheritable Class VelratoAiWorkOrders
         Return If(data, "").StartsWith(ActionPrefix, StringComparison.Ordinal)
     End Function
 
-    Friend Shared Function HandleAction(chatId As Long, session As VelratoTelegramAuthSession, data As String) As VelratoProcessResult
+    Friend Shared Function HandleAction(chatId As Long, session As SilaTelegramAuthSession, data As String) As SilaProcessResult
         ' This expects data to start with ActionPrefix, as IsAction checks. "open:<id>" splits
         ' into exactly two parts.
         Dim parts = data.Substring(ActionPrefix.Length).Split(":"c)
         Dim draftId As Guid
         If parts.Length <> 2 OrElse Not Guid.TryParse(parts(1), draftId) Then
-            Return VelratoProcessResult.CreateFailure("زر غير صالح.", "")
+            Return SilaProcessResult.CreateFailure("زر غير صالح.", "")
         End If
         ' The lookup is keyed by chat and user as well as the draft id.
         Dim entry = VelratoAiPendingDraftStore.TryGet(draftId, chatId, session.UserNo, False)
         ' The kind check stops drafts made by other tools from being executed here.
         If entry Is Nothing OrElse entry.Batch.Value(Of String)("kind") <> "work_order" Then
-            Return VelratoProcessResult.CreateFailure("انتهت هذه البطاقة أو نُفذت. اطلبها من جديد إن لزم.", "")
+            Return SilaProcessResult.CreateFailure("انتهت هذه البطاقة أو نُفذت. اطلبها من جديد إن لزم.", "")
         End If
 
         If parts(0) = "cancel" Then
             VelratoAiPendingDraftStore.Update(entry, "cancelled", Nothing)
-            Return VelratoProcessResult.CreateSuccess("ألغيتُ؛ لم يُفتح أمر عمل.", "", 0,
+            Return SilaProcessResult.CreateSuccess("ألغيتُ؛ لم يُفتح أمر عمل.", "", 0,
                 "silaai_work_order_cancelled", "", "", "", "application/pdf")
         End If
-        If parts(0) <> "open" Then Return VelratoProcessResult.CreateFailure("إجراء غير معروف.", "")
+        If parts(0) <> "open" Then Return SilaProcessResult.CreateFailure("إجراء غير معروف.", "")
 
         ' Licence and permission are checked again because the button can be pressed long
         ' after the card was prepared.
-        If Not Licensed() Then Return VelratoProcessResult.CreateFailure("ترخيص الشركة لا يشمل «أوامر العمل» أو نشاطها ليس صناعيًا.", "")
+        If Not Licensed() Then Return SilaProcessResult.CreateFailure("ترخيص الشركة لا يشمل «أوامر العمل» أو نشاطها ليس صناعيًا.", "")
         If Not VelratoAiAccess.Can(session, "workorders.order.create") Then
-            Return VelratoProcessResult.CreateFailure("ليس لديك صلاحية حفظ أمر العمل.", "")
+            Return SilaProcessResult.CreateFailure("ليس لديك صلاحية حفظ أمر العمل.", "")
         End If
         Dim order = DirectCast(entry.Batch("order"), JObject)
         ' The cost centre stored in the draft, or 0 when none was set, is passed to the same
         ' check.
         Dim probCc = CostCenterProblem(session, If(order("cost_center_id") Is Nothing, 0L, order.Value(Of Long)("cost_center_id")))
-        If probCc <> "" Then Return VelratoProcessResult.CreateFailure(probCc, "")
+        If probCc <> "" Then Return SilaProcessResult.CreateFailure(probCc, "")
         Try
             ' Create runs on the executor's connection string, not the one from the tool
             ' context.
@@ -256,17 +256,17 @@ Public NotInheritable Class VelratoAiWorkOrders
             VelratoAiPendingDraftStore.Update(entry, "saved", New JObject() From {{"work_order_id", created.Item1}})
             ' سجل عمليات سيلا AI.
             VelratoAiWebDocumentRunner.WriteAssistantHistory(VelratoSqlExecutor.GetConnectionString(), session.UserNo, 7777L, created.Item1, "حفظ معلّق من سيلا AI", "فتح أمر العمل رقم [" & created.Item2 & "]")
-            Return VelratoProcessResult.CreateSuccess(
+            Return SilaProcessResult.CreateSuccess(
                 "فُتح «" & created.Item3 & "» رقم " & created.Item2 & " — «معلّق». تجده في شاشة «أوامر العمل».",
                 "", 1, "silaai_work_order_opened", "", "", "", "application/pdf")
         Catch ex As Exception
             Dim fail = If(TypeOf ex Is System.Reflection.TargetInvocationException AndAlso ex.InnerException IsNot Nothing, ex.InnerException, ex)
-            Return VelratoProcessResult.CreateFailure("لم يُفتح أمر العمل: " & DorteNex.Truncate(fail.Message, 200), "")
+            Return SilaProcessResult.CreateFailure("لم يُفتح أمر العمل: " & DorteNex.Truncate(fail.Message, 200), "")
         End Try
     End Function
 
     ' يطابق GarmetraAmalFatrach.Save: عدّاد عمومي + تسلسل عائلة WO + إدراج الصف.
-    Private Shared Function Create(cs As String, session As VelratoTelegramAuthSession, order As JObject) As Tuple(Of Long, String, String)
+    Private Shared Function Create(cs As String, session As SilaTelegramAuthSession, order As JObject) As Tuple(Of Long, String, String)
         ' This fails before any connection is opened when the reflected method could not be
         ' found.
         If InsertValuesMethod Is Nothing Then

@@ -3,14 +3,14 @@ Imports System.Windows.Forms
 
 Public Class VelratoArchiveCanvas : Inherits DevExpress.XtraEditors.PanelControl
     Public Property Source As Image
-    Public Property Edits As VelratoArchivePageEdits
+    Public Property Edits As SilaArchivePageEdits
     Public Property Tool As String = "Pen"
     Public Property MarkColor As Color = Color.Red
     Public Property MarkWidth As Single = 3
     Public Property Zoom As Single = 1
     Public Event BeforeChange As EventHandler
     Public Event Changed As EventHandler
-    Dim active As VelratoArchiveMark
+    Dim active As SilaArchiveMark
     Dim lastPoint As PointF
     Dim cropStart As PointF
 
@@ -68,7 +68,7 @@ Public Class VelratoArchiveCanvas : Inherits DevExpress.XtraEditors.PanelControl
             Dim t = DevExpress.XtraEditors.XtraInputBox.Show("النص العربي", "كتابة على المستند", "")
             If String.IsNullOrWhiteSpace(t) Then Return
             RaiseEvent BeforeChange(Me, EventArgs.Empty)
-            Edits.Marks.Add(New VelratoArchiveMark With {.Kind = Tool, .Text = t, .ColorArgb = MarkColor.ToArgb, .Width = MarkWidth, .Points = New List(Of PointF) From {start}})
+            Edits.Marks.Add(New SilaArchiveMark With {.Kind = Tool, .Text = t, .ColorArgb = MarkColor.ToArgb, .Width = MarkWidth, .Points = New List(Of PointF) From {start}})
             RaiseEvent Changed(Me, EventArgs.Empty)
             Me.Invalidate()
             Return
@@ -90,7 +90,7 @@ Public Class VelratoArchiveCanvas : Inherits DevExpress.XtraEditors.PanelControl
             cropStart = start
         Else
             ' Two points let shapes overwrite the last one as the end while Pen appends.
-            active = New VelratoArchiveMark With {.Kind = Tool, .ColorArgb = MarkColor.ToArgb, .Width = MarkWidth, .Points = New List(Of PointF) From {start, start}}
+            active = New SilaArchiveMark With {.Kind = Tool, .ColorArgb = MarkColor.ToArgb, .Width = MarkWidth, .Points = New List(Of PointF) From {start, start}}
             Edits.Marks.Add(active)
         End If
         lastPoint = start

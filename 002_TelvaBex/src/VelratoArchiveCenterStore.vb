@@ -7,12 +7,12 @@ Public Class VelratoArchiveCenterStore
     Public ReadOnly UserID As Long
     Private ReadOnly licensing As Func(Of String, Boolean)
     Private ReadOnly sessionGuard As Action
-    Public Function Materialize(reference As VelratoArchiveFileRef, staging As VelratoArchiveStaging, Optional export As Boolean = False) As String
-        Dim archiveFile = ReadFile(reference, If(export, VelratoArchiveFolderRights.Export, VelratoArchiveFolderRights.View))
+    Public Function Materialize(reference As VelratoArchiveFileRef, staging As SilaArchiveStaging, Optional export As Boolean = False) As String
+        Dim archiveFile = ReadFile(reference, If(export, SilaArchiveFolderRights.Export, SilaArchiveFolderRights.View))
         Dim path = staging.NewPath(archiveFile.FileName)
         If reference.RevisionID <> Guid.Empty Then
             ' The review store authorizes through AuthorizeScope inside its own transactions.
-            Dim reviews = New VelratoArchiveReviewStore(ConnectionString, archiveFile.DocumentID, archiveFile.DocumentType, UserID, archiveFile.ServiceID, Sub(c, tx, action) AuthorizeScope(c, tx, archiveFile, action), CInt(archiveFile.Storage))
+            Dim reviews = New SilaArchiveReviewStore(ConnectionString, archiveFile.DocumentID, archiveFile.DocumentType, UserID, archiveFile.ServiceID, Sub(c, tx, action) AuthorizeScope(c, tx, archiveFile, action), CInt(archiveFile.Storage))
             Using connection = OpenConnection()
                 Using command = VelratoArchiveSql.ArchiveCommand(connection, Nothing, "SELECT FileName FROM dbo.TblArchiveRevision WHERE StorageKind=@storage AND FileID=@file AND RevisionID=@revision", "@storage", CInt(archiveFile.Storage), "@file", archiveFile.FileID, "@revision", reference.RevisionID)
                     Dim revisedName = Convert.ToString(command.ExecuteScalar())
@@ -27,7 +27,7 @@ Public Class VelratoArchiveCenterStore
             File.WriteAllBytes(path, MedicalServiceExecutionService.ReadAttachment(MedicalServiceExecutionService.LoadContext(ConnectionString, archiveFile.ServiceID, UserID), archiveFile.FileID, UserID))
         Else
             Using connection = OpenConnection()
-                Dim table = If(archiveFile.Storage = VelratoArchiveStorageKind.General, "dbo.TblGeneralArchiveFile", "dbo.TblScanner")
+                Dim table = If(archiveFile.Storage = SilaArchiveStorageKind.General, "dbo.TblGeneralArchiveFile", "dbo.TblScanner")
                 ' Rows without a FileName keep the image in DocumentImage, and that value is
                 ' converted to varbinary.
                 Using command = VelratoArchiveSql.ArchiveCommand(connection, Nothing, "SELECT CASE WHEN FileName IS NULL THEN CONVERT(varbinary(max),DocumentImage) ELSE FileData END FROM " & table & " WHERE IDNumber=@file AND DocumentID=@doc AND DocumentType=@kind AND ISNULL(Del,0)=0", "@file", archiveFile.FileID, "@doc", archiveFile.DocumentID, "@kind", archiveFile.DocumentType)
@@ -51,20 +51,20 @@ Public Class VelratoArchiveCenterStore
         End If
         ' Rights are checked again after the bytes are written. A revocation during a long copy
         ' then raises here instead of returning the path.
-        ReadFile(reference, If(export, VelratoArchiveFolderRights.Export, VelratoArchiveFolderRights.View)) : Return path
+        ReadFile(reference, If(export, SilaArchiveFolderRights.Export, SilaArchiveFolderRights.View)) : Return path
     End Function
     ''' <summary>General-archive moves carry revision, note and review history with the identity.</summary>
     Public Sub MoveGeneralFiles(files As IEnumerable(Of VelratoArchiveFileRef), targetFolder As Long)
         Dim selectedFiles = files.ToList()
         ' Only general-archive files may move; scanner attachments stay bound to their document.
-        If selectedFiles.Any(Function([file]) [file].Storage <> VelratoArchiveStorageKind.General) Then Throw New InvalidOperationException("لا يسمح بنقل المرفق بين مستندين أو بين المستندات والأرشيف العام.")
+        If selectedFiles.Any(Function([file]) [file].Storage <> SilaArchiveStorageKind.General) Then Throw New InvalidOperationException("لا يسمح بنقل المرفق بين مستندين أو بين المستندات والأرشيف العام.")
         Using connection = OpenConnection(), transaction = connection.BeginTransaction(IsolationLevel.Serializable)
             Dim owner = Principal(connection, transaction)
             ' The target folder needs View and Add. Each source folder needs View, Edit and
             ' Delete.
-            VelratoArchiveGeneralAccess.Demand(connection, transaction, owner, targetFolder, VelratoArchiveFolderRights.View Or VelratoArchiveFolderRights.Add)
+            VelratoArchiveGeneralAccess.Demand(connection, transaction, owner, targetFolder, SilaArchiveFolderRights.View Or SilaArchiveFolderRights.Add)
             For Each [file] In selectedFiles
-                VelratoArchiveGeneralAccess.Demand(connection, transaction, owner, [file].DocumentID, VelratoArchiveFolderRights.View Or VelratoArchiveFolderRights.Edit Or VelratoArchiveFolderRights.Delete)
+                VelratoArchiveGeneralAccess.Demand(connection, transaction, owner, [file].DocumentID, SilaArchiveFolderRights.View Or SilaArchiveFolderRights.Edit Or SilaArchiveFolderRights.Delete)
                 ' The source-folder condition confirms the file is still where the caller checked
                 ' it. Any count other than 1 throws before Commit, so the whole batch is rolled
                 ' back.
@@ -88,7 +88,7 @@ Public Class VelratoArchiveCenterStore
     Public Function ReadFolderAccess(folder As Long) As DataTable
         Using connection = OpenConnection()
             Dim owner = Principal(connection, Nothing)
-            VelratoArchiveGeneralAccess.Demand(connection, Nothing, owner, folder, VelratoArchiveFolderRights.Manage)
+            VelratoArchiveGeneralAccess.Demand(connection, Nothing, owner, folder, SilaArchiveFolderRights.Manage)
             Dim catalog = Columns(connection, Nothing)
             ' Schemas without GroupName fall back to the group number as text.
             Dim groupName = If(Has(catalog, "TblSecurity", "GroupName"), "s.GroupName", "CONVERT(nvarchar(40),s.GroupNo)")
@@ -97,11 +97,11 @@ Public Class VelratoArchiveCenterStore
         End Using
     End Function
     ''' <summary>Effective rights of the caller's group; broken inheritance is read from the folder itself or its nearest explicit ancestor.</summary>
-    Public Function EffectiveFolderRights(folder As Long) As VelratoArchiveFolderRights
+    Public Function EffectiveFolderRights(folder As Long) As SilaArchiveFolderRights
         Using connection = OpenConnection()
             Dim owner = Principal(connection, Nothing)
             ' User 0 gets every right without reading any ACL.
-            If owner.UserID = 0 Then Return VelratoArchiveFolderRights.All
+            If owner.UserID = 0 Then Return SilaArchiveFolderRights.All
             ' Recursive walk up the folder tree. A node adds its parent only while it inherits, so
             ' the chain stops at the first folder with InheritPermissions=0 or at a root. The
             ' outer filter keeps only that stopping row, so rights come from exactly one folder's
@@ -114,16 +114,16 @@ Public Class VelratoArchiveCenterStore
                     ' Rights from the matching rows are OR-ed together. No rows yields 0.
                     Do While reader.Read() : rights = rights Or reader.GetInt32(0) : Loop
                 End Using
-                Return CType(rights, VelratoArchiveFolderRights)
+                Return CType(rights, SilaArchiveFolderRights)
             End Using
         End Using
     End Function
     ''' <summary>Creation right includes seeing the selected parent; both remain server-authoritative.</summary>
-    Public Function HasFolderRight(folder As Long, right As VelratoArchiveFolderRights) As Boolean
+    Public Function HasFolderRight(folder As Long, right As SilaArchiveFolderRights) As Boolean
         Using connection = OpenConnection()
             ' A folder counts only if it is also visible, because View is always added to the
             ' requested right.
-            Return VelratoArchiveGeneralAccess.AllowedFolders(connection, Nothing, Principal(connection, Nothing), right Or VelratoArchiveFolderRights.View).AsEnumerable().Any(Function(row) CType(row("FolderID"), Long) = folder)
+            Return VelratoArchiveGeneralAccess.AllowedFolders(connection, Nothing, Principal(connection, Nothing), right Or SilaArchiveFolderRights.View).AsEnumerable().Any(Function(row) CType(row("FolderID"), Long) = folder)
         End Using
     End Function
     ''' <summary>New root folders remain a narrow administrative acquisition path.</summary>
@@ -142,7 +142,7 @@ Public Class VelratoArchiveCenterStore
         For Each requested In files
             ' ReadFile demands Edit here, and AuthorizeScope repeats the check inside the
             ' transaction.
-            Dim reference = ReadFile(requested, VelratoArchiveFolderRights.Edit)
+            Dim reference = ReadFile(requested, SilaArchiveFolderRights.Edit)
             ' Audio files are skipped and not counted.
             If VelratoArchiveAudioPlayer.Supports(reference.FileName) Then Continue For
             Using connection = OpenConnection(), transaction = connection.BeginTransaction(IsolationLevel.Serializable)
@@ -360,8 +360,8 @@ Public Class VelratoArchiveCenterStore
         If license Is Nothing OrElse session Is Nothing Then Throw New ArgumentNullException("Archive authorization callbacks")
         ConnectionString = cs : UserID = user : licensing = license : sessionGuard = session
     End Sub
-    Public Function Principal(c As SqlConnection, Optional tx As SqlTransaction = Nothing) As VelratoArchivePrincipal
-        sessionGuard.Invoke() : Return New VelratoArchivePrincipal(c, tx, UserID, licensing)
+    Public Function Principal(c As SqlConnection, Optional tx As SqlTransaction = Nothing) As SilaArchivePrincipal
+        sessionGuard.Invoke() : Return New SilaArchivePrincipal(c, tx, UserID, licensing)
     End Function
     Public Function OpenConnection() As SqlConnection
         sessionGuard.Invoke() : Dim connection As New SqlConnection(ConnectionString) : connection.Open() : Return connection
@@ -377,11 +377,11 @@ Public Class VelratoArchiveCenterStore
         ' generation here and carried by the exact background session.
         Dim generation = VelratoPermissionPriorPolicyStore.CurrentNativeGeneration(ConnectionString, UserID)
         VelratoPermissionEvaluator.Invalidate()
-        Dim level As VelratoDocumentClassificationLevel
+        Dim level As SilaDocumentClassificationLevel
         Using probe = OpenConnection()
             Dim probeUser = Principal(probe, Nothing)
             ' Top secret takes precedence over confidential.
-            level = If(probeUser.Flag("BarTopSecretDocuments"), VelratoDocumentClassificationLevel.TopSecret, If(probeUser.Flag("BarConfidentialDocuments"), VelratoDocumentClassificationLevel.Confidential, VelratoDocumentClassificationLevel.Normal))
+            level = If(probeUser.Flag("BarTopSecretDocuments"), SilaDocumentClassificationLevel.TopSecret, If(probeUser.Flag("BarConfidentialDocuments"), SilaDocumentClassificationLevel.Confidential, SilaDocumentClassificationLevel.Normal))
         End Using
         sessionGuard.Invoke()
         Dim background = VelratoDocumentClassificationSession.BindBackground(ConnectionString, UserID, level, generation)
@@ -409,7 +409,7 @@ Public Class VelratoArchiveCenterStore
     End Class
     Public Sub EnsureSchema()
         sessionGuard.Invoke() : VelratoArchiveCenterSchema.Ensure(ConnectionString)
-        Dim reviews = New VelratoArchiveReviewStore(ConnectionString, 0, 0, UserID, Guid.Empty, Sub(c, tx, action) Principal(c, tx))
+        Dim reviews = New SilaArchiveReviewStore(ConnectionString, 0, 0, UserID, Guid.Empty, Sub(c, tx, action) Principal(c, tx))
         reviews.EnsureSchema()
         ' A Full-Text setup failure is ignored. Search then falls back to metadata, and
         ' RequestIndex refuses.
@@ -427,7 +427,7 @@ Public Class VelratoArchiveCenterStore
     Private Shared Function Has(catalog As Dictionary(Of String, HashSet(Of String)), table As String, ParamArray columns As String()) As Boolean
         Return catalog.ContainsKey(table) AndAlso columns.All(Function(name) catalog(table).Contains(name))
     End Function
-    Private Shared Function ScopePredicate(definition As VelratoArchiveSourceDefinition, user As VelratoArchivePrincipal, catalog As Dictionary(Of String, HashSet(Of String))) As String
+    Private Shared Function ScopePredicate(definition As SilaArchiveSourceDefinition, user As SilaArchivePrincipal, catalog As Dictionary(Of String, HashSet(Of String))) As String
         If user.UserID = 0 Then Return ""
         Dim p As New Text.StringBuilder()
         ' When the column that carries a restriction is missing, the whole source is hidden with
@@ -457,7 +457,7 @@ Public Class VelratoArchiveCenterStore
         Return p.ToString()
     End Function
     ''' <summary>Authorized, deduplicated union population; permissions are the registry and both halves of the personnel join.</summary>
-    Friend Function AuthorizedSql(c As SqlConnection, user As VelratoArchivePrincipal, Optional tx As SqlTransaction = Nothing) As String
+    Friend Function AuthorizedSql(c As SqlConnection, user As SilaArchivePrincipal, Optional tx As SqlTransaction = Nothing) As String
         Dim catalog = Columns(c, tx), union As New List(Of String)
         Dim service = If(Has(catalog, "TblScanner", "MedicalServiceID"), "a.MedicalServiceID", "CAST(NULL AS uniqueidentifier)")
         For Each definition In VelratoArchiveSourceRegistry.Definitions()
@@ -515,14 +515,14 @@ Public Class VelratoArchiveCenterStore
         ' UNION ALL does not remove duplicates, so each branch must yield distinct files.
         Return String.Join(" UNION ALL ", union)
     End Function
-    Friend Sub PrepareQuery(c As SqlConnection, user As VelratoArchivePrincipal, Optional tx As SqlTransaction = Nothing)
+    Friend Sub PrepareQuery(c As SqlConnection, user As SilaArchivePrincipal, Optional tx As SqlTransaction = Nothing)
         ' The temp table belongs to the connection's session. It is recreated each time, so a
         ' reused connection never keeps an older user's folder list.
         Using command As New SqlCommand("IF OBJECT_ID('tempdb..#ArchiveAllowedFolder') IS NOT NULL DROP TABLE #ArchiveAllowedFolder; CREATE TABLE #ArchiveAllowedFolder(FolderID bigint PRIMARY KEY)", c, tx) : command.ExecuteNonQuery() : End Using
-        Dim roots = VelratoArchiveGeneralAccess.AllowedFolders(c, tx, user, VelratoArchiveFolderRights.View)
+        Dim roots = VelratoArchiveGeneralAccess.AllowedFolders(c, tx, user, SilaArchiveFolderRights.View)
         Using bulk As New SqlBulkCopy(c, SqlBulkCopyOptions.Default, tx) : bulk.DestinationTableName = "#ArchiveAllowedFolder" : bulk.WriteToServer(roots) : End Using
     End Sub
-    Friend Function QueryCommand(c As SqlConnection, user As VelratoArchivePrincipal, sql As String) As SqlCommand
+    Friend Function QueryCommand(c As SqlConnection, user As SilaArchivePrincipal, sql As String) As SqlCommand
         ' The four scope parameters are always bound. Callers that run inside a transaction set
         ' command.Transaction themselves.
         Return VelratoArchiveSql.ArchiveCommand(c, Nothing, sql, "@user", UserID, "@group", user.GroupID, "@cost", user.Number("TreeCostID"), "@store", user.Number("StoreID"))
@@ -540,10 +540,10 @@ Public Class VelratoArchiveCenterStore
             End If
         End If
         ' Any action not listed needs Edit.
-        Dim needed = If(action = "Read", VelratoArchiveFolderRights.View, If(action = "Add", VelratoArchiveFolderRights.Add, If(action = "Delete", VelratoArchiveFolderRights.Delete, If(action = "Export", VelratoArchiveFolderRights.Export, VelratoArchiveFolderRights.Edit))))
+        Dim needed = If(action = "Read", SilaArchiveFolderRights.View, If(action = "Add", SilaArchiveFolderRights.Add, If(action = "Delete", SilaArchiveFolderRights.Delete, If(action = "Export", SilaArchiveFolderRights.Export, SilaArchiveFolderRights.Edit))))
         ' General files are decided by folder rights alone, and the scanner checks below are
         ' skipped.
-        If reference.Storage = VelratoArchiveStorageKind.General Then VelratoArchiveGeneralAccess.Demand(c, tx, user, reference.DocumentID, needed Or VelratoArchiveFolderRights.View) : Return
+        If reference.Storage = SilaArchiveStorageKind.General Then VelratoArchiveGeneralAccess.Demand(c, tx, user, reference.DocumentID, needed Or SilaArchiveFolderRights.View) : Return
         PrepareQuery(c, user, tx)
         ' SourceKey must match as well. A file visible under one source cannot be authorized
         ' through another, and the count must be exactly one.
@@ -570,7 +570,7 @@ Public Class VelratoArchiveCenterStore
             End Using
         End Using
     End Function
-    Public Function ReadFile(reference As VelratoArchiveFileRef, Optional action As VelratoArchiveFolderRights = VelratoArchiveFolderRights.View) As VelratoArchiveFileRef
+    Public Function ReadFile(reference As VelratoArchiveFileRef, Optional action As SilaArchiveFolderRights = SilaArchiveFolderRights.View) As VelratoArchiveFileRef
         Using connection = OpenConnection()
             Dim user = Principal(connection)
             PrepareQuery(connection, user)
@@ -580,19 +580,19 @@ Public Class VelratoArchiveCenterStore
                 If table.Rows.Count <> 1 Then Throw New UnauthorizedAccessException("الملف غير متاح في نطاق صلاحياتك.")
                 ' The revision comes from the caller and is not checked against this file here.
                 Dim result = FromRow(table.Rows(0)) : result.RevisionID = reference.RevisionID
-                If result.Storage = VelratoArchiveStorageKind.General Then
+                If result.Storage = SilaArchiveStorageKind.General Then
                     ' The requested action is demanded as given, without adding View as
                     ' AuthorizeScope does.
                     VelratoArchiveGeneralAccess.Demand(connection, Nothing, user, result.DocumentID, action)
-                ElseIf action <> VelratoArchiveFolderRights.View Then
-                    If action = VelratoArchiveFolderRights.Delete AndAlso Not user.Flag("ChDeleteHaraka") Then Throw New UnauthorizedAccessException("لا تملك صلاحية الحذف.")
+                ElseIf action <> SilaArchiveFolderRights.View Then
+                    If action = SilaArchiveFolderRights.Delete AndAlso Not user.Flag("ChDeleteHaraka") Then Throw New UnauthorizedAccessException("لا تملك صلاحية الحذف.")
                     If result.ServiceID <> Guid.Empty Then
                         ' Every mutating action on a service file must meet
                         ' the current editor gate of its execution.
                         Dim execution = MedicalServiceExecutionService.LoadContext(ConnectionString, result.ServiceID, UserID)
                         ' Export is still allowed on a read-only service.
-                        If action <> VelratoArchiveFolderRights.Export AndAlso execution.IsReadOnly Then Throw New UnauthorizedAccessException("الخدمة للقراءة فقط.")
-                    ElseIf action <> VelratoArchiveFolderRights.Export Then
+                        If action <> SilaArchiveFolderRights.Export AndAlso execution.IsReadOnly Then Throw New UnauthorizedAccessException("الخدمة للقراءة فقط.")
+                    ElseIf action <> SilaArchiveFolderRights.Export Then
                         Dim definition = VelratoArchiveSourceRegistry.Definitions().Single(Function(x) x.Key = result.SourceKey)
                         Columns(connection, Nothing)
                         DemandDocumentWrite(connection, Nothing, user, definition, result.DocumentID)
@@ -635,7 +635,7 @@ Public Class VelratoArchiveCenterStore
     End Sub
     ''' <summary>The sender's current classification level must still cover the
     ''' underlying voucher; the receiver's own level is checked at resolution.</summary>
-    Friend Shared Sub DemandSharingClassification(c As SqlConnection, tx As SqlTransaction, user As VelratoArchivePrincipal, reference As VelratoArchiveFileRef)
+    Friend Shared Sub DemandSharingClassification(c As SqlConnection, tx As SqlTransaction, user As SilaArchivePrincipal, reference As VelratoArchiveFileRef)
         ' The column may not exist. Running the query through sp_executesql keeps the batch from
         ' failing to compile when it is missing.
         Using command = VelratoArchiveSql.ArchiveCommand(c, tx, "IF COL_LENGTH(N'dbo.TblProgSetting',N'DocumentClassificationEnabled') IS NULL SELECT 0 ELSE EXEC sys.sp_executesql N'SELECT COUNT(*) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 AND DocumentClassificationEnabled=1'")
@@ -649,7 +649,7 @@ Public Class VelratoArchiveCenterStore
             If value Is Nothing OrElse value Is DBNull.Value OrElse Convert.ToInt32(value) > userLevel Then Throw New UnauthorizedAccessException("لم تعد مشاركة الملف مسموحة.")
         End Using
     End Sub
-    Private Shared Sub DemandDocumentWrite(c As SqlConnection, tx As SqlTransaction, user As VelratoArchivePrincipal, definition As VelratoArchiveSourceDefinition, id As Long)
+    Private Shared Sub DemandDocumentWrite(c As SqlConnection, tx As SqlTransaction, user As SilaArchivePrincipal, definition As SilaArchiveSourceDefinition, id As Long)
         ' Every document-bound write needs ChEditHaraka.
         If Not user.Flag("ChEditHaraka") Then Throw New UnauthorizedAccessException("لا تملك صلاحية تعديل المستند.")
         Dim condition As String
@@ -670,7 +670,7 @@ Public Class VelratoArchiveCenterStore
         End Using
     End Sub
     Friend Shared Function FromRow(row As DataRow) As VelratoArchiveFileRef
-        Return New VelratoArchiveFileRef With {.Storage = CType(VelratoArchiveSql.ArchiveNumber(row, "StorageKind", 0), VelratoArchiveStorageKind), .FileID = VelratoArchiveSql.ArchiveNumber(row, "FileID", 0), .DocumentID = VelratoArchiveSql.ArchiveNumber(row, "DocumentID", 0), .DocumentType = VelratoArchiveSql.ArchiveNumber(row, "DocumentType", 0), .ServiceID = If(row.IsNull("ServiceID"), Guid.Empty, CType(row("ServiceID"), Guid)), .SourceKey = VelratoArchiveSql.ArchiveString(row, "SourceKey"), .SourceName = VelratoArchiveSql.ArchiveString(row, "SourceName"), .SheetName = VelratoArchiveSql.ArchiveString(row, "SheetName"), .RecordTitle = VelratoArchiveSql.ArchiveString(row, "RecordTitle"), .FileName = VelratoArchiveSql.ArchiveString(row, "FileName"), .FileType = VelratoArchiveSql.ArchiveString(row, "FileType"), .GroupName = VelratoArchiveSql.ArchiveString(row, "GroupName"), .SavedAt = If(row.IsNull("SavedAt"), Date.MinValue, CDate(row("SavedAt"))), .Title = VelratoArchiveSql.ArchiveString(row, "Title"), .Description = VelratoArchiveSql.ArchiveString(row, "Description"), .VersionNumber = VelratoArchiveSql.ArchiveNumber(row, "VersionNumber", 0), .RevisionID = If(Not row.Table.Columns.Contains("RevisionID") OrElse row.IsNull("RevisionID"), Guid.Empty, CType(row("RevisionID"), Guid)), .SearchState = VelratoArchiveSql.ArchiveString(row, "SearchState"), .Location = VelratoArchiveSql.ArchiveString(row, "Location"), .MatchReason = VelratoArchiveSql.ArchiveString(row, "MatchReason"), .Snippet = VelratoArchiveSql.ArchiveString(row, "Snippet")}
+        Return New VelratoArchiveFileRef With {.Storage = CType(VelratoArchiveSql.ArchiveNumber(row, "StorageKind", 0), SilaArchiveStorageKind), .FileID = VelratoArchiveSql.ArchiveNumber(row, "FileID", 0), .DocumentID = VelratoArchiveSql.ArchiveNumber(row, "DocumentID", 0), .DocumentType = VelratoArchiveSql.ArchiveNumber(row, "DocumentType", 0), .ServiceID = If(row.IsNull("ServiceID"), Guid.Empty, CType(row("ServiceID"), Guid)), .SourceKey = VelratoArchiveSql.ArchiveString(row, "SourceKey"), .SourceName = VelratoArchiveSql.ArchiveString(row, "SourceName"), .SheetName = VelratoArchiveSql.ArchiveString(row, "SheetName"), .RecordTitle = VelratoArchiveSql.ArchiveString(row, "RecordTitle"), .FileName = VelratoArchiveSql.ArchiveString(row, "FileName"), .FileType = VelratoArchiveSql.ArchiveString(row, "FileType"), .GroupName = VelratoArchiveSql.ArchiveString(row, "GroupName"), .SavedAt = If(row.IsNull("SavedAt"), Date.MinValue, CDate(row("SavedAt"))), .Title = VelratoArchiveSql.ArchiveString(row, "Title"), .Description = VelratoArchiveSql.ArchiveString(row, "Description"), .VersionNumber = VelratoArchiveSql.ArchiveNumber(row, "VersionNumber", 0), .RevisionID = If(Not row.Table.Columns.Contains("RevisionID") OrElse row.IsNull("RevisionID"), Guid.Empty, CType(row("RevisionID"), Guid)), .SearchState = VelratoArchiveSql.ArchiveString(row, "SearchState"), .Location = VelratoArchiveSql.ArchiveString(row, "Location"), .MatchReason = VelratoArchiveSql.ArchiveString(row, "MatchReason"), .Snippet = VelratoArchiveSql.ArchiveString(row, "Snippet")}
     End Function
     Public Function ReadFolders() As DataTable
         Using connection = OpenConnection()
@@ -690,7 +690,7 @@ Public Class VelratoArchiveCenterStore
                 If parent = 0 Then
                     If Not user.Permission("ChArchiveGeneralManage") Then Throw New UnauthorizedAccessException("لا تملك صلاحية إنشاء مجلد عام رئيسي.")
                 Else
-                    VelratoArchiveGeneralAccess.Demand(connection, transaction, user, parent, VelratoArchiveFolderRights.Manage)
+                    VelratoArchiveGeneralAccess.Demand(connection, transaction, user, parent, SilaArchiveFolderRights.Manage)
                 End If
                 Dim id As Long
                 ' Root folders never inherit. Child folders inherit by default.
@@ -713,7 +713,7 @@ Public Class VelratoArchiveCenterStore
         Using connection = OpenConnection()
             Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
                 Dim user = Principal(connection, transaction)
-                VelratoArchiveGeneralAccess.Demand(connection, transaction, user, folder, VelratoArchiveFolderRights.Manage)
+                VelratoArchiveGeneralAccess.Demand(connection, transaction, user, folder, SilaArchiveFolderRights.Manage)
                 ' Each rights value must fit in the six bits, 0 to 63.
                 If rights.Any(Function(pair) pair.Value < 0 OrElse pair.Value > 63) Then Throw New ArgumentException("صلاحيات المجلد غير صالحة.")
                 ' A root folder can never inherit. The ACL is replaced wholesale, not merged.
@@ -731,7 +731,7 @@ Public Class VelratoArchiveCenterStore
     Public Sub DeleteFolder(folder As Long)
         Using connection = OpenConnection()
             Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
-                VelratoArchiveGeneralAccess.Demand(connection, transaction, Principal(connection, transaction), folder, VelratoArchiveFolderRights.Manage)
+                VelratoArchiveGeneralAccess.Demand(connection, transaction, Principal(connection, transaction), folder, SilaArchiveFolderRights.Manage)
                 ' THROW aborts the batch, so only empty folders are deleted. Soft-deleted files
                 ' still count as content.
                 Using command = VelratoArchiveSql.ArchiveCommand(connection, transaction, "IF EXISTS(SELECT 1 FROM dbo.TblGeneralArchiveFolder WHERE ParentID=@folder) OR EXISTS(SELECT 1 FROM dbo.TblGeneralArchiveFile WHERE DocumentID=@folder) THROW 51000,N'انقل الملفات واحذف الفروع أولًا؛ المجلد غير فارغ.',1; DELETE dbo.TblGeneralArchiveAcl WHERE FolderID=@folder; DELETE dbo.TblGeneralArchiveFolder WHERE FolderID=@folder", "@folder", folder) : command.ExecuteNonQuery() : End Using
@@ -742,14 +742,14 @@ Public Class VelratoArchiveCenterStore
     Public Sub SaveMetadata(reference As VelratoArchiveFileRef, title As String, description As String)
         If String.IsNullOrWhiteSpace(title) OrElse title.Length > 255 OrElse (description & "").Length > 2000 Then Throw New ArgumentException("العنوان مطلوب بحد 255 حرفًا والوصف بحد 2000 حرف.")
         ' The file is verified outside the transaction, then checked again inside it.
-        Dim verified = ReadFile(reference, VelratoArchiveFolderRights.Edit)
+        Dim verified = ReadFile(reference, SilaArchiveFolderRights.Edit)
         Using connection = OpenConnection()
             Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
                 Principal(connection, transaction) : AuthorizeScope(connection, transaction, verified, "Edit")
                 ' The update falls back to an insert when no metadata row exists.
                 Using command = VelratoArchiveSql.ArchiveCommand(connection, transaction, "UPDATE dbo.TblArchiveFileMetadata SET Title=@title,Description=@description,NormalizedText=@normalized,EditUser=@user,EditedAt=SYSUTCDATETIME() WHERE StorageKind=@storage AND FileID=@file; IF @@ROWCOUNT=0 INSERT dbo.TblArchiveFileMetadata(StorageKind,FileID,Title,Description,NormalizedText,EditUser) VALUES(@storage,@file,@title,@description,@normalized,@user)", "@storage", CInt(verified.Storage), "@file", verified.FileID, "@title", title.Trim(), "@description", If(description, ""), "@normalized", VelratoArchiveSearchText.Normalize(title & " " & description), "@user", UserID) : command.ExecuteNonQuery() : End Using
                 ' Scanner files are logged with folder 0.
-                GeneralEvent(connection, transaction, If(verified.Storage = VelratoArchiveStorageKind.General, verified.DocumentID, 0L), verified.FileID, "تعديل بيانات الملف", verified.Identity & " " & title.Trim()) : transaction.Commit()
+                GeneralEvent(connection, transaction, If(verified.Storage = SilaArchiveStorageKind.General, verified.DocumentID, 0L), verified.FileID, "تعديل بيانات الملف", verified.Identity & " " & title.Trim()) : transaction.Commit()
             End Using
         End Using
     End Sub
@@ -757,7 +757,7 @@ Public Class VelratoArchiveCenterStore
     Public Sub AuthorizeRecording(c As SqlConnection, tx As SqlTransaction, reference As VelratoArchiveFileRef)
         ' General files and existing files go through the Add check. A FileID of 0 or below is the
         ' first attachment to a record.
-        If reference.Storage = VelratoArchiveStorageKind.General OrElse reference.FileID > 0 Then AuthorizeScope(c, tx, reference, "Add") : Return
+        If reference.Storage = SilaArchiveStorageKind.General OrElse reference.FileID > 0 Then AuthorizeScope(c, tx, reference, "Add") : Return
         Dim user = Principal(c, tx), catalog = Columns(c, tx)
         For Each definition In VelratoArchiveSourceRegistry.Definitions()
             ' An ambiguous source is considered only when the caller names it.

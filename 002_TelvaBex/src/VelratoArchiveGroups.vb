@@ -23,7 +23,7 @@ Public NotInheritable Class VelratoArchiveGroups
     Public Shared Function Read(c As SqlConnection, tx As SqlTransaction, doc As Long, kind As Long, service As Guid) As DataTable
         Using cmd = Command(c, tx, "SELECT GroupID,GroupName,ParentGroupName,Version FROM dbo.TblArchiveGroup WHERE DocumentID=@doc AND DocumentType=@kind AND MedicalServiceID=@service ORDER BY GroupName", doc, kind, service) : Using adapter = New SqlDataAdapter(cmd) : Dim groupTable = New DataTable() : adapter.Fill(groupTable) : Return groupTable : End Using : End Using
     End Function
-    Public Shared Sub Change(c As SqlConnection, tx As SqlTransaction, doc As Long, kind As Long, service As Guid, user As Long, action As String, name As String, replacement As String, selected As IList(Of VelratoArchiveEntry))
+    Public Shared Sub Change(c As SqlConnection, tx As SqlTransaction, doc As Long, kind As Long, service As Guid, user As Long, action As String, name As String, replacement As String, selected As IList(Of SilaArchiveEntry))
         name = Normalize(name) : replacement = Normalize(replacement)
         If action = "CreateChild" Then
             If String.IsNullOrWhiteSpace(name) OrElse String.IsNullOrWhiteSpace(replacement) OrElse replacement.Contains("/") Then Throw New ArgumentException("اختر المجلد الأب واكتب اسم الفرع دون علامة /.")
@@ -81,7 +81,7 @@ Public NotInheritable Class VelratoArchiveGroups
                     cmd.Parameters.AddWithValue("@id", entry.IDNumber) : cmd.Parameters.AddWithValue("@old", Normalize(entry.FileGroup)) : cmd.Parameters.AddWithValue("@new", replacement)
                     If cmd.ExecuteNonQuery() <> 1 Then Throw New DBConcurrencyException("تغيّر ملف أو أنه تابع لخدمة طبية؛ حدّث الأرشيف قبل النقل.")
                 End Using
-                VelratoArchiveReviewStore.RecordEvent(c, tx, doc, kind, service, entry.IDNumber, user, "نقل ملف", (If(String.IsNullOrEmpty(entry.FileGroup), "بدون مجلد", entry.FileGroup)) & " → " & (If(replacement = "", "بدون مجلد", replacement)), 0)
+                SilaArchiveReviewStore.RecordEvent(c, tx, doc, kind, service, entry.IDNumber, user, "نقل ملف", (If(String.IsNullOrEmpty(entry.FileGroup), "بدون مجلد", entry.FileGroup)) & " → " & (If(replacement = "", "بدون مجلد", replacement)), 0)
             Next
         Else
             ' The empty name stands for ungrouped files and cannot be renamed or deleted.

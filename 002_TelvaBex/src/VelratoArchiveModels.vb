@@ -1,7 +1,7 @@
 Public Class VelratoArchiveFileRef
     Public Const GeneralDocumentType As Long = -2147483000
 
-    Public Property Storage As VelratoArchiveStorageKind
+    Public Property Storage As SilaArchiveStorageKind
     Public Property FileID As Long
     Public Property RevisionID As Guid
     Public Property DocumentID As Long

@@ -51,7 +51,7 @@ Public NotInheritable Class VelratoBotHelpService
     Public Shared Function BuildHelpResponses(
         ByVal isAuthenticated As Boolean,
         Optional ByVal sessionUserName As String = "",
-        Optional ByVal logContext As VelratoAiLogContext = Nothing
+        Optional ByVal logContext As SilaAiLogContext = Nothing
     ) As List(Of TelegramResponse)
 
         Dim result As New List(Of TelegramResponse)()
@@ -79,11 +79,11 @@ Public NotInheritable Class VelratoBotHelpService
     Private Shared Function BuildFullGuidePdfResponse(
         ByVal isAuthenticated As Boolean,
         ByVal sessionUserName As String,
-        ByVal logContext As VelratoAiLogContext
+        ByVal logContext As SilaAiLogContext
     ) As TelegramResponse
 
         Try
-            Dim pdfResult As VelratoPdfExportResult =
+            Dim pdfResult As SilaPdfExportResult =
                 VelratoPdfResultExporter.Export(
                     VelratoBotUsageGuideCatalog.BuildReport(isAuthenticated, sessionUserName),
                     logContext

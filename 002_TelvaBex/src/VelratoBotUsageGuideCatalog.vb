@@ -49,8 +49,8 @@ Public NotInheritable Class VelratoBotUsageGuideCatalog
         Return builder.ToString().Trim()
     End Function
 
-    Public Shared Function BuildReport(isAuthenticated As Boolean, sessionUserName As String) As VelratoGenericTableReport
-        Dim report As New VelratoGenericTableReport() With {
+    Public Shared Function BuildReport(isAuthenticated As Boolean, sessionUserName As String) As SilaGenericTableReport
+        Dim report As New SilaGenericTableReport() With {
             .Title = GuideTitle,
             .Caption = GuideTitle,
             .FileName = GuideFileName,
@@ -1075,7 +1075,7 @@ Public NotInheritable Class VelratoBotUsageGuideCatalog
         Return items
     End Function
 
-    Private Shared Sub AddGuideColumns(report As VelratoGenericTableReport)
+    Private Shared Sub AddGuideColumns(report As SilaGenericTableReport)
         report.Columns.Add(New VelratoGenericTableColumn() With {.FieldName = "section", .Caption = B("2YLYs9mF"), .Alignment = "right", .Width = 120})
         report.Columns.Add(New VelratoGenericTableColumn() With {.FieldName = "question", .Caption = B("2KfZhNiz2KTYp9mEINin2YTZhdiq2YjZgti5"), .Alignment = "right", .Width = 170})
         report.Columns.Add(New VelratoGenericTableColumn() With {.FieldName = "examples", .Caption = B("2KPZhdir2YTYqSDYqtix2LPZhNmH2Kcg2YTZhNio2YjYqg=="), .Alignment = "right", .Width = 250})
@@ -1083,8 +1083,8 @@ Public NotInheritable Class VelratoBotUsageGuideCatalog
         report.Columns.Add(New VelratoGenericTableColumn() With {.FieldName = "notes", .Caption = B("2YXZhNin2K3YuNin2Kog2YfYp9mF2Kk="), .Alignment = "right", .Width = 220})
     End Sub
 
-    Private Shared Sub AddGuideRow(report As VelratoGenericTableReport, item As VelratoBotUsageGuideItem)
-        Dim row As New VelratoGenericTableRow()
+    Private Shared Sub AddGuideRow(report As SilaGenericTableReport, item As VelratoBotUsageGuideItem)
+        Dim row As New SilaGenericTableRow()
         row.Cells.Add(item.SectionName)
         row.Cells.Add(item.UserQuestion)
         row.Cells.Add(item.InputExamples)

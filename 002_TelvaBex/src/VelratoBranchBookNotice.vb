@@ -44,7 +44,7 @@ Public NotInheritable Class VelratoBranchBookNotice
     ''' sheet is the current branch's own, already shown, or on any failure.
     ''' </summary>
     Public Shared Function ShowOnce(owner As Form, sheetId As Long, sheetBranchId As Long,
-                                    Optional statusBar As VelratoSaveStatusBar = Nothing, Optional statusLabel As Control = Nothing) As Boolean
+                                    Optional statusBar As SilaSaveStatusBar = Nothing, Optional statusLabel As Control = Nothing) As Boolean
         Try
             ' Nothing is recorded when the sheet is not another branch's, so WasShown stays
             ' False for such sheets.

@@ -2,6 +2,6 @@
 ''' Carries a local branch profile together with a flag for reaching its copy.
 ''' </summary>
 Public NotInheritable Class VelratoBranchDirectOpen
-    Public Property Profile As VelratoBranchLocalProfile
+    Public Property Profile As SilaBranchLocalProfile
     Public Property CopyReachable As Boolean
 End Class

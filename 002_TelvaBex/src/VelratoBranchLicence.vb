@@ -218,7 +218,7 @@ Public NotInheritable Class VelratoBranchLicence
 #End Region
 #Region " Reading the grant "
 
-    Public Shared Function TryRead(rootFolder As String, database As String) As VelratoBranchLicenceGrant
+    Public Shared Function TryRead(rootFolder As String, database As String) As SilaBranchLicenceGrant
         Try
             Dim grantPath = Path.Combine(FolderFor(rootFolder, database), GrantFileName)
             If Not File.Exists(grantPath) Then Return Nothing
@@ -231,7 +231,7 @@ Public NotInheritable Class VelratoBranchLicence
             Dim businessId As Guid
             If Not Guid.TryParseExact(businessText, "D", businessId) Then Return Nothing
 
-            Dim grant As New VelratoBranchLicenceGrant With {
+            Dim grant As New SilaBranchLicenceGrant With {
                 .Route = If(document.Value(Of String)("route"), String.Empty),
                 .ConfirmedUtc = VelratoOfflineLogin.ParseUtc(If(document.Value(Of String)("confirmed_utc"), String.Empty)),
                 .TimeSource = If(document.Value(Of String)("source"), String.Empty),
@@ -292,7 +292,7 @@ Public NotInheritable Class VelratoBranchLicence
                                     Optional expectedRoute As String = Nothing,
                                     Optional expectedProduct As String = Nothing,
                                     Optional expectedBusiness As Guid? = Nothing,
-                                    Optional registryScope As String = Nothing) As VelratoOfflineLicenceDecision
+                                    Optional registryScope As String = Nothing) As SilaOfflineLicenceDecision
         Dim grant = TryRead(rootFolder, database)
         If grant Is Nothing Then Return VelratoOfflineLicence.Refuse(VelratoOfflineLicenceOutcome.NotVerifiable, "grant-missing", Nothing)
         If expectedRoute IsNot Nothing AndAlso Not String.Equals(expectedRoute, grant.Route, StringComparison.Ordinal) Then Return VelratoOfflineLicence.Refuse(VelratoOfflineLicenceOutcome.NotVerifiable, "grant-route", Nothing)
@@ -312,7 +312,7 @@ Public NotInheritable Class VelratoBranchLicence
             End Try
         End If
 
-        Dim card As New VelratoOfflineCompanyCard With {
+        Dim card As New SilaOfflineCompanyCard With {
             .CompanyKey = CompanyKey(grant.Database, grant.BusinessId)
         }
         card.Licence = New VelratoOfflineLicenceFacts With {

@@ -40,13 +40,13 @@ Public NotInheritable Class VelratoBranchLocalCopyService
     ''' محمّل ملف تعريف الشركة محليًا. يمكن استبداله في الاختبار لتفادي
     ''' حالة الجهاز المضيف التي يقرؤها VelratoBranchProfileStore.TryLoad.
     ''' </summary>
-    Public Shared ProfileLoader As Func(Of String, VelratoBranchLocalProfile) = AddressOf VelratoBranchProfileStore.TryLoad
+    Public Shared ProfileLoader As Func(Of String, SilaBranchLocalProfile) = AddressOf VelratoBranchProfileStore.TryLoad
 
     ''' <summary>فحص وصول الشركة المباشرة باتصال قصير المهلة. يُستبدل في الاختبارات.</summary>
     Public Shared ProbeCompany As Func(Of String, Boolean) = AddressOf CompanyAnswers
 
     ''' <summary>المنفذ الفعلي للتحديث الكامل. يُستبدل في الاختبارات.</summary>
-    Public Shared Runner As Func(Of String, VelratoBranchLocalProfile, IProgress(Of String), CancellationToken, VelratoBranchRemoteCopyResult) = Function(cs, profile, progress, token) VelratoBranchRemoteCopy.PullAndRefresh(cs, profile, progress, token)
+    Public Shared Runner As Func(Of String, SilaBranchLocalProfile, IProgress(Of String), CancellationToken, VelratoBranchRemoteCopyResult) = Function(cs, profile, progress, token) VelratoBranchRemoteCopy.PullAndRefresh(cs, profile, progress, token)
 
     ''' <summary>سجل الخدمة.</summary>
     Public Shared Log As Action(Of String) = AddressOf WriteServiceLog
@@ -166,7 +166,7 @@ Public NotInheritable Class VelratoBranchLocalCopyService
     ''' <summary>
     ''' تنفّذ دورة واحدة ثم ترجع.
     ''' </summary>
-    Public Shared Function RunPass(nowUtc As DateTime) As VelratoBranchRefreshTrigger
+    Public Shared Function RunPass(nowUtc As DateTime) As SilaBranchRefreshTrigger
         Dim branchDb As String
         Dim companyCs As String
         Dim token As CancellationToken
@@ -177,9 +177,9 @@ Public NotInheritable Class VelratoBranchLocalCopyService
             token = If(_cancel Is Nothing, CancellationToken.None, _cancel.Token)
         End SyncLock
         ' An empty database means the service is not started, so no pass runs.
-        If String.IsNullOrEmpty(branchDb) Then Return VelratoBranchRefreshTrigger.None
+        If String.IsNullOrEmpty(branchDb) Then Return SilaBranchRefreshTrigger.None
         Dim profile = ProfileLoader.Invoke(branchDb)
-        If profile Is Nothing Then Return VelratoBranchRefreshTrigger.None
+        If profile Is Nothing Then Return SilaBranchRefreshTrigger.None
         Dim localCs = profile.ConnectionString(15)
 
         ' استعادة آخر نجاح من الملف بعد إعادة التشغيل تمنع إعادة التحديث بلا داعٍ.
@@ -220,9 +220,9 @@ Public NotInheritable Class VelratoBranchLocalCopyService
         If demand AndAlso Not _demandRetry Then _demandSinceUtc = nowUtc
         ' The schedule gets local time as well as UTC; everything else in the pass uses UTC.
         Dim trigger = VelratoBranchRefreshSchedule.Decide(_state, nowUtc, nowUtc.ToLocalTime(), OutboxSettled(localCs, profile.Database), online, demand)
-        If trigger = VelratoBranchRefreshTrigger.None Then Return trigger
+        If trigger = SilaBranchRefreshTrigger.None Then Return trigger
         ' إعادة انتظار طلب فوري هي ضجيج خالص، فلا تُسجَّل.
-        Dim quietDemandRetry = trigger = VelratoBranchRefreshTrigger.OnDemand AndAlso _demandRetry
+        Dim quietDemandRetry = trigger = SilaBranchRefreshTrigger.OnDemand AndAlso _demandRetry
         If Not quietDemandRetry Then Log("LOCAL_COPY_REFRESH " & trigger.ToString())
         PoolReleaser.Invoke(localCs)
         ' The measured time covers both the direct attempt and any mailbox fallback.
@@ -235,12 +235,12 @@ Public NotInheritable Class VelratoBranchLocalCopyService
         VelratoBranchRefreshSchedule.NoteAttempt(_state, result.Status, DateTime.UtcNow, watch.Elapsed)
         LastResult = result
         ' طلب فوري معلّق بانتظار الجلسات أو الوثائق يبقى حيًّا حتى تنقضي DemandKeep.
-        If trigger = VelratoBranchRefreshTrigger.OnDemand Then
+        If trigger = SilaBranchRefreshTrigger.OnDemand Then
             ' Only a waiting result with an open-sessions, unknown-sessions or
             ' pending-documents code keeps the request alive. Any other outcome, or an expired
             ' window, ends it.
             If String.Equals(result.Status, "waiting", StringComparison.Ordinal) AndAlso
-               (result.Code = VelratoBranchSeedCode.SessionsOpen OrElse result.Code = VelratoBranchSeedCode.SessionsUnknown OrElse result.Code = VelratoBranchSeedCode.PendingDocuments) AndAlso
+               (result.Code = SilaBranchSeedCode.SessionsOpen OrElse result.Code = SilaBranchSeedCode.SessionsUnknown OrElse result.Code = SilaBranchSeedCode.PendingDocuments) AndAlso
                _demandSinceUtc.HasValue AndAlso nowUtc - _demandSinceUtc.Value < DemandKeep Then
                 ' The flag is set again so the next tick retries the request without a new
                 ' call to RequestRefreshNow.
@@ -262,7 +262,7 @@ Public NotInheritable Class VelratoBranchLocalCopyService
     ''' يلجأ إلى محرّك البريد عند تعذّر المسار المباشر، وبشرط تفعيل البريد
     ''' لهذه النسخة المحلية.
     ''' </summary>
-    Private Shared Function MailboxFallback(direct As VelratoBranchRemoteCopyResult, profile As VelratoBranchLocalProfile, localCs As String, companyCs As String, hasCloudDevice As Boolean, token As CancellationToken) As VelratoBranchRemoteCopyResult
+    Private Shared Function MailboxFallback(direct As VelratoBranchRemoteCopyResult, profile As SilaBranchLocalProfile, localCs As String, companyCs As String, hasCloudDevice As Boolean, token As CancellationToken) As VelratoBranchRemoteCopyResult
         Try
             ' With no company connection string and no cloud device, the direct path has no
             ' source, so the mailbox is the only route.
@@ -281,16 +281,16 @@ Public NotInheritable Class VelratoBranchLocalCopyService
                 Case "off", "not_provisioned", "unreachable"
                     Return direct
                 Case "refreshed"
-                    Return New VelratoBranchRemoteCopyResult With {.Status = "done", .Code = VelratoBranchSeedCode.Ok, .Line = mailbox.Line, .Detail = "mailbox refreshed"}
+                    Return New VelratoBranchRemoteCopyResult With {.Status = "done", .Code = SilaBranchSeedCode.Ok, .Line = mailbox.Line, .Detail = "mailbox refreshed"}
                 Case Else
                     Dim waitCode = mailbox.WaitCode
                     ' A "sent" mailbox run with a Failed wait code is treated as pending
                     ' documents. It becomes "waiting", which lets an on-demand request re-arm
                     ' instead of ending.
-                    If waitCode = VelratoBranchSeedCode.Failed AndAlso String.Equals(mailbox.Status, "sent", StringComparison.Ordinal) Then
-                        waitCode = VelratoBranchSeedCode.PendingDocuments
+                    If waitCode = SilaBranchSeedCode.Failed AndAlso String.Equals(mailbox.Status, "sent", StringComparison.Ordinal) Then
+                        waitCode = SilaBranchSeedCode.PendingDocuments
                     End If
-                    If waitCode = VelratoBranchSeedCode.SessionsOpen OrElse waitCode = VelratoBranchSeedCode.SessionsUnknown OrElse waitCode = VelratoBranchSeedCode.PendingDocuments Then
+                    If waitCode = SilaBranchSeedCode.SessionsOpen OrElse waitCode = SilaBranchSeedCode.SessionsUnknown OrElse waitCode = SilaBranchSeedCode.PendingDocuments Then
                         Return New VelratoBranchRemoteCopyResult With {.Status = "waiting", .Code = waitCode, .Line = mailbox.Line, .Detail = "mailbox " & mailbox.Status & " " & mailbox.Detail}
                     End If
                     ' Any other mailbox status becomes "failed" with no code set.
@@ -365,7 +365,7 @@ Public NotInheritable Class VelratoBranchLocalCopyService
     ''' إعدادات اتصال الخدمة على النسخة المحلية: خادم الملف المحلي وبيانات
     ''' دخوله، وباقي الإعدادات من إعدادات الشركة.
     ''' </summary>
-    Public Shared Function LocalServiceConfig(companyDatabase As String, onlineConfig As VelratoServiceConnectionConfig, Optional ByRef localProfile As VelratoBranchLocalProfile = Nothing) As VelratoServiceConnectionConfig
+    Public Shared Function LocalServiceConfig(companyDatabase As String, onlineConfig As VelratoServiceConnectionConfig, Optional ByRef localProfile As SilaBranchLocalProfile = Nothing) As VelratoServiceConnectionConfig
         Try
             Dim profile = ProfileLoader.Invoke(companyDatabase)
             ' The result is Nothing whenever there is no local profile or no online
@@ -419,7 +419,7 @@ Public NotInheritable Class VelratoBranchLocalCopyService
                 Return result
             End If
             Dim cloudDevice = VelratoBranchRemoteCopy.CloudDeviceLoader.Invoke(profile.CompanyDatabase)
-            Dim companyLink As VelratoBranchCompanyLinkData = Nothing
+            Dim companyLink As SilaBranchCompanyLinkData = Nothing
             If cloudDevice Is Nothing AndAlso
                 Not VelratoBranchOutboxUpload.TryReadLink(VelratoBranchOutboxUpload.StoreFolderFor(branchConnectionString), companyLink) Then
                 result.Line = "ربط الشركة غير محفوظ. اضبطه من «ربط الشركة» ثم أعد المحاولة."

@@ -190,12 +190,12 @@ Public NotInheritable Class VelratoBranchMachineStore
         ' MirrorFolders always returns at least the local folder, so mirrors(0) exists.
         Dim mirrors = MirrorFolders(storeKey)
         ' إن كان المخزن مقفلاً وعليه شفاء جارٍ يُعاد الفتح بعد ثانية، ست مرات على الأكثر.
-        Dim res As VelratoOfflineOpenResult = Nothing
+        Dim res As SilaOfflineOpenResult = Nothing
         ' Retries only while the store is InUse and heal.running exists: at most six attempts with
         ' one-second pauses between them, each open waiting up to 3000 ms for the mutex.
         For attempt As Integer = 1 To 6
             res = VelratoOfflineStore.Open(rootPath, storeKey, machine, Function() DateTime.UtcNow,
-                                        New VelratoOfflineStoreOptions With {
+                                        New SilaOfflineStoreOptions With {
                                             .MutexWaitMs = 3000, .MachineScope = True,
                                             .FileMirrorFolder = mirrors(0), .FileMirrorFolder2 = If(mirrors.Count > 1, mirrors(1), String.Empty)})
             If res.Status <> VelratoOfflineOpenStatus.InUse Then Exit For
@@ -621,7 +621,7 @@ Public NotInheritable Class VelratoBranchMachineStore
             Dim files = 0
             Dim gapLeft = False
             Dim mainIndex As Dictionary(Of String, FileInfo) = Nothing
-            Using mainMutex As VelratoOfflineMutexHolder = VelratoOfflineMutexHolder.TryAcquire(
+            Using mainMutex As SilaOfflineMutexHolder = SilaOfflineMutexHolder.TryAcquire(
                 VelratoOfflineStore.StoreMutexName(main), 3000, True)
                 ' Someone else holds the store, so nothing is healed this time and nothing is
                 ' recorded as done.
@@ -1154,7 +1154,7 @@ Public NotInheritable Class VelratoBranchMachineStore
             Dim mutexName = "VelratoBranchStoreMove-" & Convert.ToBase64String(Encoding.UTF8.GetBytes(storeKey)
                                                                             ).Replace("/", "_").Replace("+", "-").Replace("=", String.Empty)
             If mutexName.Length > 60 Then mutexName = mutexName.Substring(0, 60)
-            Using mutex As VelratoOfflineMutexHolder = VelratoOfflineMutexHolder.TryAcquire(mutexName, 20000, True)
+            Using mutex As SilaOfflineMutexHolder = SilaOfflineMutexHolder.TryAcquire(mutexName, 20000, True)
                 ' After 20 seconds without the mutex, the store stays in the legacy layout for
                 ' this call.
                 If mutex Is Nothing Then Return "failed"

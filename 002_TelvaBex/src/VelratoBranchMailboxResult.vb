@@ -7,7 +7,7 @@ Public NotInheritable Class VelratoBranchMailboxResult
     ''' <summary>
     ''' Starts as Failed until the exchange sets another code.
     ''' </summary>
-    Public Property WaitCode As VelratoBranchSeedCode = VelratoBranchSeedCode.Failed
+    Public Property WaitCode As SilaBranchSeedCode = SilaBranchSeedCode.Failed
     ''' <summary>
     ''' Stays Nothing when no snapshot time is set.
     ''' </summary>

@@ -29,7 +29,7 @@ Public NotInheritable Class VelratoBranchMailboxSnapshotMade
     ''' <summary>
     ''' Created with the object and has no setter, so callers add rows to it rather than replace it.
     ''' </summary>
-    Public ReadOnly Property Coverage As List(Of VelratoBranchSnapshotCoverage) =
-        New List(Of VelratoBranchSnapshotCoverage)()
+    Public ReadOnly Property Coverage As List(Of SilaBranchSnapshotCoverage) =
+        New List(Of SilaBranchSnapshotCoverage)()
 
 End Class

@@ -36,19 +36,19 @@ Public NotInheritable Class VelratoBranchMigration
     ''' The shared delegates are swapped in tests. Being shared fields, a replacement applies to
     ''' every caller in the process.
     ''' </summary>
-    Public Shared ProfileLoader As Func(Of String, VelratoBranchLocalProfile) = AddressOf VelratoBranchProfileStore.TryLoad
-    Public Shared ProfileSaver As Action(Of VelratoBranchLocalProfile, String) = AddressOf VelratoBranchProfileStore.Save
+    Public Shared ProfileLoader As Func(Of String, SilaBranchLocalProfile) = AddressOf VelratoBranchProfileStore.TryLoad
+    Public Shared ProfileSaver As Action(Of SilaBranchLocalProfile, String) = AddressOf VelratoBranchProfileStore.Save
     Public Shared Registrar As Action(Of String, VelratoBranchLocalCopyEntry) = AddressOf VelratoBranchLocalCopyRegistry.Register
     Public Shared RegistryReader As Func(Of String, Integer, VelratoBranchLocalCopyEntry) = AddressOf VelratoBranchLocalCopyRegistry.ReadForBranch
     Public Shared BookReturner As Action(Of String, Long) = AddressOf ReturnBooks
     Public Shared SafetyReader As Func(Of String, VelratoBranchRefreshSafety) = AddressOf VelratoBranchSeedService.ReadRefreshSafety
-    Public Shared Sender As Func(Of String, VelratoBranchOutboxSendResult) = AddressOf VelratoBranchOutboxUpload.SendNow
+    Public Shared Sender As Func(Of String, SilaBranchOutboxSendResult) = AddressOf VelratoBranchOutboxUpload.SendNow
     Public Shared CompanyProbe As Func(Of String, Boolean) = AddressOf OpensWith
     Public Shared NetworkNamer As Func(Of String, String) = AddressOf NetworkNameOf
     Public Shared SettingsWriter As Action(Of String, String, String) = AddressOf WriteConnectionSettings
     Public Shared RegistryNameReader As Func(Of String) = AddressOf ReadRegistryName
     Public Shared CloudBound As Func(Of Boolean) = Function() VelratoCloudRuntime.IsOnline
-    Public Shared ServiceMover As Func(Of String, VelratoBranchCompanyLinkData, String) = AddressOf MoveServiceToCompany
+    Public Shared ServiceMover As Func(Of String, SilaBranchCompanyLinkData, String) = AddressOf MoveServiceToCompany
     Public Shared ServiceChildReader As Func(Of Boolean) = Function() VelratoHeadlessCompanyHost.IsHeadless
     Public Shared MainMarkReader As Func(Of Boolean) = Function() My.Settings.IsMainServer
     Public Shared MainMarkClearer As Action = AddressOf ClearMainDeviceMark
@@ -128,7 +128,7 @@ Public NotInheritable Class VelratoBranchMigration
             ' When not running as the headless host there is no service to move, which counts as
             ' success.
             If Not ServiceChildReader() Then Return True
-            Dim link As VelratoBranchCompanyLinkData = Nothing
+            Dim link As SilaBranchCompanyLinkData = Nothing
             Try
                 link = ReadLink(branchCs)
             Catch ex As Exception When TypeOf ex Is SqlException _
@@ -149,7 +149,7 @@ Public NotInheritable Class VelratoBranchMigration
     End Function
 
     Private Shared Function MoveServiceToCompany(branchCs As String,
-                                                 link As VelratoBranchCompanyLinkData) As String
+                                                 link As SilaBranchCompanyLinkData) As String
         Try
             Dim linked = VelratoServiceConnectionConfig.Load()
             ' A default config, or one already marked BranchOnly, yields "none". Because the moved
@@ -219,15 +219,15 @@ Public NotInheritable Class VelratoBranchMigration
     ''' شوط واحد لفرع واحد: يرسل ما تراكم، ثم يسجّل نسخة الفرع في الشركة
     ''' ويحفظ ملفها متى وصل كل شيء.
     ''' </summary>
-    Public Shared Function RunPass(branchCs As String) As VelratoBranchOnlineMoveResult
-        Dim result As New VelratoBranchOnlineMoveResult()
+    Public Shared Function RunPass(branchCs As String) As SilaBranchOnlineMoveResult
+        Dim result As New SilaBranchOnlineMoveResult()
         Try
             ' Returns without calling Made, so Status keeps its default and CurrentLine is left
             ' unchanged.
             If String.IsNullOrWhiteSpace(branchCs) Then Return result
 
             Dim branch As VelratoBranchServerRow = Nothing
-            Dim link As VelratoBranchCompanyLinkData = Nothing
+            Dim link As SilaBranchCompanyLinkData = Nothing
             Try
                 branch = VelratoBranchServerStore.TryRead(branchCs)
                 If branch Is Nothing Then Return result
@@ -253,7 +253,7 @@ Public NotInheritable Class VelratoBranchMigration
             End If
 
             Dim storeKey As String = VelratoBranchOutboxHost.StoreKeyFor(branchCs)
-            Using holder = VelratoOfflineMutexHolder.TryAcquire(
+            Using holder = SilaOfflineMutexHolder.TryAcquire(
                         "VelratoBranchMigration-" & Hash(storeKey), 0, True)
                 If holder Is Nothing Then Return Made(result, "busy", String.Empty)
                 ' Checked again under the mutex because another holder may have saved the profile
@@ -334,7 +334,7 @@ Public NotInheritable Class VelratoBranchMigration
                 End Try
                 result.Registered = True
 
-                Dim profile As New VelratoBranchLocalProfile() With {
+                Dim profile As New SilaBranchLocalProfile() With {
                     .CompanyDatabase = link.Database.Trim(),
                     .Server = builder.DataSource,
                     .Database = builder.InitialCatalog,
@@ -376,15 +376,15 @@ Public NotInheritable Class VelratoBranchMigration
     ''' شوط واحد لجهاز الفرع: متى سُجّلت نسخة الفرع في الشركة وبلغ الجهاز
     ''' قاعدة السجل، يحفظ ملف الفرع إن لزم ويربط الجهاز بخادم الشركة.
     ''' </summary>
-    Public Shared Function PcPass(branchCs As String) As VelratoBranchOnlineMoveResult
-        Dim result As New VelratoBranchOnlineMoveResult()
+    Public Shared Function PcPass(branchCs As String) As SilaBranchOnlineMoveResult
+        Dim result As New SilaBranchOnlineMoveResult()
         Try
             ' Nothing is done when the cloud runtime is online or a local copy is already active.
             If String.IsNullOrWhiteSpace(branchCs) OrElse CloudBound() OrElse
                VelratoConnectionSettings.LocalCopyActive Then Return result
             Dim branch As VelratoBranchServerRow = VelratoBranchServerStore.TryRead(branchCs)
             If branch Is Nothing Then Return result
-            Dim link As VelratoBranchCompanyLinkData = ReadLink(branchCs)
+            Dim link As SilaBranchCompanyLinkData = ReadLink(branchCs)
             If link Is Nothing Then Return result
             Dim companyCs As String = VelratoBranchOutboxUpload.CompanyConnectionString(link)
             ' An empty line clears the status line while the company server cannot be reached.
@@ -413,7 +413,7 @@ Public NotInheritable Class VelratoBranchMigration
             If Not CompanyProbe(linkLine.ConnectionString) Then
                 Return Made(result, "needs_technician", PcNeedsTechnicianLine)
             End If
-            Dim profile As VelratoBranchLocalProfile = ProfileLoader(link.Database)
+            Dim profile As SilaBranchLocalProfile = ProfileLoader(link.Database)
             ' AndAlso binds tighter than OrElse. The profile is saved when none exists, or when
             ' the existing one is not a server-PC profile and NeedsSave says so. A server-PC
             ' profile is never overwritten here.
@@ -434,9 +434,9 @@ Public NotInheritable Class VelratoBranchMigration
         End Try
     End Function
 
-    Private Shared Function Made(result As VelratoBranchOnlineMoveResult,
+    Private Shared Function Made(result As SilaBranchOnlineMoveResult,
                                  status As String,
-                                 line As String) As VelratoBranchOnlineMoveResult
+                                 line As String) As SilaBranchOnlineMoveResult
         result.Status = status
         result.Line = line
         ' Every status set here also replaces CurrentLine, and RunPass and PcPass share it. An
@@ -445,14 +445,14 @@ Public NotInheritable Class VelratoBranchMigration
         Return result
     End Function
 
-    Private Shared Function ReadLink(branchCs As String) As VelratoBranchCompanyLinkData
-        Dim stored As VelratoBranchCompanyLinkData = Nothing
+    Private Shared Function ReadLink(branchCs As String) As SilaBranchCompanyLinkData
+        Dim stored As SilaBranchCompanyLinkData = Nothing
         If VelratoBranchOutboxUpload.TryReadLink(
                 VelratoBranchOutboxUpload.StoreFolderFor(branchCs), stored) Then Return stored
         Dim seedLink = VelratoBranchSeedService.ReadCompanyLink(branchCs)
         ' An incomplete seed link gives Nothing, which callers treat as nothing to do.
         If seedLink Is Nothing OrElse Not seedLink.IsComplete Then Return Nothing
-        Return New VelratoBranchCompanyLinkData() With {
+        Return New SilaBranchCompanyLinkData() With {
             .Server = seedLink.Engine.Trim(),
             .Database = seedLink.Database.Trim(),
             .LoginName = seedLink.LoginName.Trim(),

@@ -342,7 +342,7 @@ Partial Public NotInheritable Class VelratoBranchOutbox
                     String.Equals(row.Hash, hash, StringComparison.OrdinalIgnoreCase) OrElse row.VoidSeq <> 0 Then
                 Return False
             End If
-            Dim note As VelratoOfflineStateInfo = Nothing
+            Dim note As SilaOfflineStateInfo = Nothing
             If _bySeq IsNot Nothing Then _bySeq.TryGetValue(row.Seq, note)
             ' A send the store reports as failed is rebuilt rather than kept.
             If note IsNot Nothing AndAlso note.State = "failed" Then Return False

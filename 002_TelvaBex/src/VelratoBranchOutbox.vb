@@ -9,13 +9,13 @@ Partial Public NotInheritable Class VelratoBranchOutbox
         ' ختما الدليل والأصناف: ما دونهما موجود قبل الجلسة.
         Private ReadOnly _treeMark As Long
         Private ReadOnly _itemMark As Long
-        Private ReadOnly _result As VelratoBranchOutboxRunResult
+        Private ReadOnly _result As SilaBranchOutboxRunResult
         Private ReadOnly _partyMarks As Lazy(Of Long())
         ''' <summary>
         ''' This maps a store sequence number to its state, for deciding what a deleted card's
         ''' request can still become.
         ''' </summary>
-        Private _bySeq As Dictionary(Of Long, VelratoOfflineStateInfo)
+        Private _bySeq As Dictionary(Of Long, SilaOfflineStateInfo)
         ' رقم إصدار نسخة السيرفر (لإخفاء الميزات التي لا تدعمها نسختها).
         Public CompanyVersion As String
 
@@ -232,7 +232,7 @@ Partial Public NotInheritable Class VelratoBranchOutbox
             ' State 1 with a positive Seq means a request was already sealed in the store for this
             ' row, so its store state decides whether it can still be withdrawn.
             If row.State = 1 AndAlso row.Seq > 0L Then
-                Dim info As VelratoOfflineStateInfo = Nothing
+                Dim info As SilaOfflineStateInfo = Nothing
                 _bySeq.TryGetValue(row.Seq, info)
                 ' A Seq missing from _bySeq is treated as pending, so a void is still attempted.
                 Dim state = If(info Is Nothing, "pending", info.State)

@@ -1,5 +1,5 @@
 Public NotInheritable Class VelratoBranchOutboxDevice
-    Implements IVelratoBranchOutboxDevice
+    Implements ISilaBranchOutboxDevice
 
     ''' <summary>
     ''' Best-effort registration. It returns quietly when the store is busy, already provisioned
@@ -7,13 +7,13 @@ Public NotInheritable Class VelratoBranchOutboxDevice
     ''' so callers never see an exception.
     ''' </summary>
     Public Sub EnsureOutboxDevice(branchConnectionString As String) _
-        Implements IVelratoBranchOutboxDevice.EnsureOutboxDevice
+        Implements ISilaBranchOutboxDevice.EnsureOutboxDevice
         Try
             Dim reason As String = String.Empty
             ' The reason text is discarded. A busy store simply skips this pass.
             Using store = VelratoBranchOutboxUpload.TryOpenOutboxStore(branchConnectionString, reason)
                 If store Is Nothing OrElse store.IsProvisioned Then Exit Sub
-                Dim link As VelratoBranchCompanyLinkData = Nothing
+                Dim link As SilaBranchCompanyLinkData = Nothing
                 If Not VelratoBranchOutboxUpload.TryReadLink(store.Folder, link) Then Exit Sub
                 Dim provisionMessage As String = String.Empty
                 VelratoBranchOutboxUpload.TryProvision(

@@ -579,7 +579,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
     End Function
 
     Private Function CommissionRows(d As VelratoBranchOutboxDocument,
-                                     sentLines As HashSet(Of String)) As List(Of VelratoOfflineCommissionRow)
+                                     sentLines As HashSet(Of String)) As List(Of SilaOfflineCommissionRow)
         ' A missing table gives Nothing, which leaves RepRows unset. A table without rows gives an
         ' empty list.
         If Lng(Value("SELECT CASE WHEN OBJECT_ID(N'dbo.TblFatoraNisba',N'U') IS NULL THEN 0 ELSE 1 END")) <> 1 Then
@@ -598,12 +598,12 @@ Public NotInheritable Class VelratoBranchOutboxReader
                "0 ItemID,0 ItemNisbaID,0 FatoraHarakaID") &
             " FROM TblFatoraNisba WHERE FatoraID=" & S(d.Id) & " AND DocumentType=" & S(d.Sheet) &
             " ORDER BY IDNumber")
-        Dim rows = New List(Of VelratoOfflineCommissionRow)
+        Dim rows = New List(Of SilaOfflineCommissionRow)
         For Each r As DataRow In nisba.Rows
             Dim rule = Txt(r("NisbaQema"), 100)
             ' A row without a rule is not sent.
             If rule = "" Then Continue For
-            Dim commission = New VelratoOfflineCommissionRow With {
+            Dim commission = New SilaOfflineCommissionRow With {
                 .AccountId = Lng(r("TreeID")),
                 .Rule = rule,
                 .Note = Txt(r("NisbaNote"), 500)}
@@ -783,7 +783,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
                     "SELECT * FROM TblEsal WHERE EsalID=" & S(d.Id) & " AND DocumentType=" & S(d.Sheet)).Rows(0)
                 Dim receiptCurrency = Lng(h("CurrID"))
                 Dim foreign = receiptCurrency <> _baseCurrency AndAlso receiptCurrency > 0
-                Dim receipt As New VelratoOfflineReceiptCapture With {
+                Dim receipt As New SilaOfflineReceiptCapture With {
                     .SheetId = d.Sheet,
                     .CurrencyId = CInt(Math.Max(1L, receiptCurrency)),
                     .Rate = RateOf(receiptCurrency, Dec(h("CurrSarf"))),
@@ -880,7 +880,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
                     ' according to the line's own currency.
                     Dim debit = If(foreign, Dec(leg("Currma")), Dec(leg("ma")))
                     Dim credit = If(foreign, Dec(leg("Currda")), Dec(leg("da")))
-                    Dim jl As New VelratoOfflineJournalLine With {
+                    Dim jl As New SilaOfflineJournalLine With {
                         .LineId = "l" & lineIndex.ToString(Inv),
                         .AccountId = Lng(leg("TreeID")),
                         .Debit = If(debit > 0D, D3(debit), ""),
@@ -926,11 +926,11 @@ Public NotInheritable Class VelratoBranchOutboxReader
         ' and a later duplicate id replaces the earlier one.
         Dim captured = If(invoice IsNot Nothing, invoice.Lines, stock.Lines)
 
-        Dim bySource As New Dictionary(Of String, VelratoOfflineCaptureLine)(StringComparer.Ordinal)
+        Dim bySource As New Dictionary(Of String, SilaOfflineCaptureLine)(StringComparer.Ordinal)
         For Each captureLine In captured
             bySource(captureLine.LineId) = captureLine
         Next
-        Dim giftLine As VelratoOfflineCaptureLine = Nothing
+        Dim giftLine As SilaOfflineCaptureLine = Nothing
         If lines.Columns.Contains("ItemAledafat") Then
             For Each l As DataRow In lines.Rows
                 ' Blank or whitespace-only extras are skipped. The text sent is cut at 4000
@@ -1058,7 +1058,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
     End Sub
 
     Private Function LineOf(l As DataRow, foreign As Boolean,
-                            Optional withSerials As Boolean = False) As VelratoOfflineCaptureLine
+                            Optional withSerials As Boolean = False) As SilaOfflineCaptureLine
         ' A foreign line takes its price from the currency column. A base line takes it from the
         ' local column, falling back to the currency column when the local one is zero.
         Dim price = If(foreign, Dec(l("CurrSar")), Dec(l("Sar")))
@@ -1071,7 +1071,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
             ' against 0.03 for Sar, so 10 becomes the price.
             price = Dec(l("CurrSar"))
         End If
-        Dim line = New VelratoOfflineCaptureLine With {
+        Dim line = New SilaOfflineCaptureLine With {
             .LineId = "h" & S(Lng(l("IDNumber"))),
             .ItemId = CInt(Lng(l("ItemID"))),
             .UnitId = CInt(Lng(l("UnitID"))),
@@ -1166,7 +1166,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
     ''' A journal line gets its own currency and rate only where they differ from the journal's. It
     ''' gets a local amount only where the converted amount misses the stored one.
     ''' </summary>
-    Private Sub FillJournalLineMoney(jl As VelratoOfflineJournalLine, l As DataRow,
+    Private Sub FillJournalLineMoney(jl As SilaOfflineJournalLine, l As DataRow,
                                      journalCurrency As Long, journalRate As Decimal)
         Dim currency = Lng(l("CurrID"))
         ' A line without a currency counts as base, so in a base-currency journal it never gets a
@@ -1206,7 +1206,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
         End If
     End Sub
 
-    Private Sub FillReceiptReplay(m As VelratoOfflineReceiptCapture, h As DataRow, d As VelratoBranchOutboxDocument, foreign As Boolean)
+    Private Sub FillReceiptReplay(m As SilaOfflineReceiptCapture, h As DataRow, d As VelratoBranchOutboxDocument, foreign As Boolean)
         If h.Table.Columns.Contains("TreeName_da") AndAlso Not IsDBNull(h("TreeName_da")) Then
             m.CreditAccountName = Convert.ToString(h("TreeName_da"), Inv)
         End If
@@ -1423,7 +1423,7 @@ Public NotInheritable Class VelratoBranchOutboxReader
             count.BranchApprovedTime = CType(h("ApprovalTime"), TimeSpan).ToString("hh\:mm\:ss", Inv)
         End If
         For Each l As DataRow In lines.Rows
-            Dim line As New VelratoOfflineCaptureLine With {
+            Dim line As New SilaOfflineCaptureLine With {
                 .LineId = "m" & S(Lng(l("JardSessionLineID"))),
                 .ItemId = CInt(Lng(l("ItemID"))),
                 .UnitId = CInt(Lng(l("UnitID"))),

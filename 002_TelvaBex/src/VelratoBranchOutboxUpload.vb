@@ -61,7 +61,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
         Return VelratoBranchMachineStore.FolderFor(VelratoBranchOutboxHost.StoreKeyFor(branchConnectionString))
     End Function
 
-    Public Shared Sub SaveLink(storeFolder As String, link As VelratoBranchCompanyLinkData)
+    Public Shared Sub SaveLink(storeFolder As String, link As SilaBranchCompanyLinkData)
         ' A missing or unusable link is rejected before anything is written.
         If link Is Nothing OrElse Not link.IsUsable Then Throw New ArgumentException(NameOf(link))
         Dim json As New JObject()
@@ -95,7 +95,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
         VelratoBranchMachineStore.MirrorLooseFile(storeFolder, path)
     End Sub
 
-    Public Shared Function TryReadLink(storeFolder As String, ByRef link As VelratoBranchCompanyLinkData) As Boolean
+    Public Shared Function TryReadLink(storeFolder As String, ByRef link As SilaBranchCompanyLinkData) As Boolean
         link = Nothing
         Try
             Dim path As String = LinkFilePath(storeFolder)
@@ -110,7 +110,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
                 reader.MaxDepth = 6
                 json = JObject.Load(reader)
             End Using
-            Dim value As New VelratoBranchCompanyLinkData With {
+            Dim value As New SilaBranchCompanyLinkData With {
                 .Server = Convert.ToString(json("server"), Inv),
                 .Database = Convert.ToString(json("database"), Inv),
                 .LoginName = Convert.ToString(json("login"), Inv),
@@ -128,7 +128,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
         End Try
     End Function
 
-    Public Shared Function CompanyConnectionString(link As VelratoBranchCompanyLinkData) As String
+    Public Shared Function CompanyConnectionString(link As SilaBranchCompanyLinkData) As String
         ' The 8-second connect timeout keeps an unreachable office from holding a send for
         ' long. Certificates are trusted unchecked unless the company is cloud.
         Dim builder As New SqlConnectionStringBuilder With {
@@ -174,7 +174,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
             If store Is Nothing Then Return False
             ' A store that is already provisioned returns True without needing a link.
             If store.IsProvisioned Then Return True
-            Dim link As VelratoBranchCompanyLinkData = Nothing
+            Dim link As SilaBranchCompanyLinkData = Nothing
             ' The stored link must be readable even though the connection string is passed in.
             If Not TryReadLink(store.Folder, link) Then
                 message = "no_link"
@@ -192,20 +192,20 @@ Public NotInheritable Class VelratoBranchOutboxUpload
         End Try
     End Function
 
-    Public Shared Function SendNow(branchConnectionString As String) As VelratoBranchOutboxSendResult
+    Public Shared Function SendNow(branchConnectionString As String) As SilaBranchOutboxSendResult
         Return SendNowCore(branchConnectionString, Nothing, False)
     End Function
 
-    Friend Shared Function SendNowInteractive(branchConnectionString As String) As VelratoBranchOutboxSendResult
+    Friend Shared Function SendNowInteractive(branchConnectionString As String) As SilaBranchOutboxSendResult
         Return SendNowCore(branchConnectionString, Nothing, True)
     End Function
 
-    Friend Shared Function SendNowAuto(branchConnectionString As String, processToken As CancellationToken) As VelratoBranchOutboxSendResult
+    Friend Shared Function SendNowAuto(branchConnectionString As String, processToken As CancellationToken) As SilaBranchOutboxSendResult
         Return SendNowCore(branchConnectionString, processToken, False)
     End Function
 
-    Private Shared Function SendNowCore(branchConnectionString As String, processToken As CancellationToken, interactiveStoreWait As Boolean) As VelratoBranchOutboxSendResult
-        Dim result As New VelratoBranchOutboxSendResult()
+    Private Shared Function SendNowCore(branchConnectionString As String, processToken As CancellationToken, interactiveStoreWait As Boolean) As SilaBranchOutboxSendResult
+        Dim result As New SilaBranchOutboxSendResult()
         Dim reason As String = String.Empty
         ' The store stays open for the whole send, from sealing through to mirroring.
         Using store As VelratoOfflineStore = OpenOutboxStoreForSend(branchConnectionString, interactiveStoreWait, reason)
@@ -214,10 +214,10 @@ Public NotInheritable Class VelratoBranchOutboxUpload
                 result.Message = reason
                 Return result
             End If
-            Dim runResult As VelratoBranchOutboxRunResult =
+            Dim runResult As SilaBranchOutboxRunResult =
                 VelratoBranchOutbox.RunOnce(branchConnectionString, store, 1, 500)
             result.Built = runResult.Sealed
-            Dim link As VelratoBranchCompanyLinkData = Nothing
+            Dim link As SilaBranchCompanyLinkData = Nothing
             If Not TryReadLink(store.Folder, link) Then
                 ' This separates a provisioned store that lost its link from one that was
                 ' never linked.
@@ -236,8 +236,8 @@ Public NotInheritable Class VelratoBranchOutboxUpload
             Dim connectionString As String = CompanyConnectionString(link)
             ' Nothing is deposited when the binding check says this branch belongs to another
             ' company.
-            If VelratoBranchBinding.Judge("upload", link.Database, branchConnectionString, connectionString, Nothing).Verdict =
-               VelratoBranchBinding.Verdict.Other Then
+            If SilaBranchBinding.Judge("upload", link.Database, branchConnectionString, connectionString, Nothing).Verdict =
+               SilaBranchBinding.Verdict.Other Then
                 result.Status = "other_company"
                 result.Message = "مستندات هذا الفرع لم تُرسل لأن النسخة لا تخص الشركة المتصلة."
                 Return result
@@ -331,15 +331,15 @@ Public NotInheritable Class VelratoBranchOutboxUpload
             Dim mailboxOnly As Boolean = False
             Using store As VelratoOfflineStore = TryOpenOutboxStore(branchConnectionString, reason)
                 If store Is Nothing OrElse Not store.IsProvisioned Then Return -1
-                Dim link As VelratoBranchCompanyLinkData = Nothing
+                Dim link As SilaBranchCompanyLinkData = Nothing
                 ' With no link, or when the office read fails, the mailbox route is used
                 ' instead.
                 If Not TryReadLink(store.Folder, link) Then
                     mailboxOnly = True
                 Else
                     Dim connectionString As String = CompanyConnectionString(link)
-                    If VelratoBranchBinding.Judge("upload", link.Database, branchConnectionString,
-                               connectionString, Nothing).Verdict = VelratoBranchBinding.Verdict.Other Then
+                    If SilaBranchBinding.Judge("upload", link.Database, branchConnectionString,
+                               connectionString, Nothing).Verdict = SilaBranchBinding.Verdict.Other Then
                         Return -1
                     End If
                     Dim readResult As VelratoOfflineReadResult = VelratoOfflineSync.ReadResults(connectionString, store)
@@ -378,7 +378,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
             If Not store.IsProvisioned Then Return "not_provisioned"
             ' Pending documents are sealed first so the exported file includes them.
             VelratoBranchOutbox.RunOnce(branchConnectionString, store, 5, 500)
-            Dim fileResult As VelratoOfflineFileExportResult =
+            Dim fileResult As SilaOfflineFileExportResult =
                 VelratoOfflineFileSync.Export(store, targetFolder, Nothing)
             filePath = fileResult.FilePath
             Return fileResult.Status
@@ -451,7 +451,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
 
             Dim reason As String = String.Empty
             Dim mailboxWork As Boolean = False
-            Dim link As VelratoBranchCompanyLinkData = Nothing
+            Dim link As SilaBranchCompanyLinkData = Nothing
             ' The store is closed before sending because SendNowAuto opens it again itself.
             Using store As VelratoOfflineStore = TryOpenOutboxStore(branchConnectionString, reason)
                 If store Is Nothing Then Return
@@ -463,7 +463,7 @@ Public NotInheritable Class VelratoBranchOutboxUpload
                 ' passed to SendNowAuto.
                 Dim budget As CancellationTokenSource =
                     New CancellationTokenSource(TimeSpan.FromSeconds(AutoUploadProcessBudgetSeconds))
-                Dim uploadResult As VelratoBranchOutboxSendResult
+                Dim uploadResult As SilaBranchOutboxSendResult
                 Try
                     uploadResult = SendNowAuto(branchConnectionString, budget.Token)
                 Finally

@@ -31,9 +31,9 @@ Public NotInheritable Class VelratoBranchPcLink
         "IF OBJECT_ID(N'dbo.TblBranch',N'U') IS NULL SELECT CONVERT(bigint,0) BranchID,CONVERT(nvarchar(200),N'') BranchName WHERE 1=0 ELSE EXEC sys.sp_executesql N'SELECT CONVERT(bigint,BranchID) BranchID,CONVERT(nvarchar(200),BranchName) BranchName FROM dbo.TblBranch WHERE ISNULL(Del,0)=0'; END"
 
     ''' <summary>Test seam: override the load so tests never touch disk.</summary>
-    Friend Shared TestLoad As Func(Of String, VelratoBranchLocalProfile)
+    Friend Shared TestLoad As Func(Of String, SilaBranchLocalProfile)
     ''' <summary>Test seam: override the save so tests never touch disk.</summary>
-    Friend Shared TestSave As Action(Of VelratoBranchLocalProfile, String)
+    Friend Shared TestSave As Action(Of SilaBranchLocalProfile, String)
     ''' <summary>Test seam: override the refresh note so tests never touch disk.</summary>
     Friend Shared TestNoteRefreshed As Action(Of String, DateTime)
 
@@ -71,7 +71,7 @@ Public NotInheritable Class VelratoBranchPcLink
     End Function
 
     ''' <summary>True when the profile must be (re)written.</summary>
-    Public Shared Function NeedsSave(existing As VelratoBranchLocalProfile, entry As VelratoBranchLocalCopyEntry) As Boolean
+    Public Shared Function NeedsSave(existing As SilaBranchLocalProfile, entry As VelratoBranchLocalCopyEntry) As Boolean
         ' An unusable entry never causes a write, whatever the stored profile holds.
         If Not VelratoBranchLocalCopyRegistry.IsUsable(entry) Then
             Return False
@@ -93,10 +93,10 @@ Public NotInheritable Class VelratoBranchPcLink
 
     ''' <summary>Profile address derived from one register entry.</summary>
     Public Shared Function ProfileFor(companyDatabase As String, branchName As String,
-                                      entry As VelratoBranchLocalCopyEntry) As VelratoBranchLocalProfile
+                                      entry As VelratoBranchLocalCopyEntry) As SilaBranchLocalProfile
         ' Always marks the profile as not a server PC. RememberedIdentity is left for the caller
         ' to set.
-        Return New VelratoBranchLocalProfile With {
+        Return New SilaBranchLocalProfile With {
             .CompanyDatabase = companyDatabase,
             .Server = entry.ServerName,
             .Database = entry.DatabaseName,
@@ -242,12 +242,12 @@ Public NotInheritable Class VelratoBranchPcLink
         End Try
     End Function
 
-    Private Shared Function LoadProfile(companyDatabase As String) As VelratoBranchLocalProfile
+    Private Shared Function LoadProfile(companyDatabase As String) As SilaBranchLocalProfile
         If TestLoad IsNot Nothing Then Return TestLoad(companyDatabase)
         Return VelratoBranchProfileStore.TryLoad(companyDatabase)
     End Function
 
-    Private Shared Sub SaveProfile(profile As VelratoBranchLocalProfile, secret As String)
+    Private Shared Sub SaveProfile(profile As SilaBranchLocalProfile, secret As String)
         If TestSave IsNot Nothing Then
             TestSave(profile, secret)
         Else

@@ -12,7 +12,7 @@ Public NotInheritable Class VelratoBranchProfileStore
     Private Shared _state As Integer
     Private Shared ReadOnly Entropy As Byte() = Encoding.UTF8.GetBytes("VelratoBranch|profile|v1")
     Private Shared ReadOnly Gate As New Object()
-    Private Shared _items As New List(Of VelratoBranchProfileRecord)
+    Private Shared _items As New List(Of SilaBranchProfileRecord)
     Private Shared _stamp As Date = Date.MinValue
     Private Shared _stampPath As String = String.Empty
 
@@ -45,7 +45,7 @@ Public NotInheritable Class VelratoBranchProfileStore
     Friend Shared Sub ResetCache()
         SyncLock Gate
             _state = 0
-            _items = New List(Of VelratoBranchProfileRecord)()
+            _items = New List(Of SilaBranchProfileRecord)()
             _stamp = Date.MinValue
             _stampPath = String.Empty
             DiskChecks = 0
@@ -59,7 +59,7 @@ Public NotInheritable Class VelratoBranchProfileStore
         End SyncLock
     End Function
 
-    Public Shared Function TryLoad(companyDatabase As String) As VelratoBranchLocalProfile
+    Public Shared Function TryLoad(companyDatabase As String) As SilaBranchLocalProfile
         If String.IsNullOrWhiteSpace(companyDatabase) Then Return Nothing
 
         SyncLock Gate
@@ -75,8 +75,8 @@ Public NotInheritable Class VelratoBranchProfileStore
         End SyncLock
     End Function
 
-    Public Shared Function ListAll() As List(Of VelratoBranchLocalProfile)
-        Dim result As New List(Of VelratoBranchLocalProfile)()
+    Public Shared Function ListAll() As List(Of SilaBranchLocalProfile)
+        Dim result As New List(Of SilaBranchLocalProfile)()
 
         SyncLock Gate
             EnsureLoaded()
@@ -90,7 +90,7 @@ Public NotInheritable Class VelratoBranchProfileStore
         Return result
     End Function
 
-    Public Shared Sub Save(profile As VelratoBranchLocalProfile, password As String)
+    Public Shared Sub Save(profile As SilaBranchLocalProfile, password As String)
         If profile Is Nothing Then Throw New ArgumentNullException(NameOf(profile))
         If String.IsNullOrWhiteSpace(profile.CompanyDatabase) Then Throw New ArgumentException(NameOf(profile.CompanyDatabase))
         If String.IsNullOrWhiteSpace(profile.Server) OrElse String.IsNullOrWhiteSpace(profile.Database) Then
@@ -102,7 +102,7 @@ Public NotInheritable Class VelratoBranchProfileStore
                 Dim records = ReadFileForReplace()
                 Dim currentDb As String = profile.CompanyDatabase.Trim()
                 Dim existing = records.Find(Function(r) String.Equals(r.CompanyDatabase, currentDb, StringComparison.OrdinalIgnoreCase))
-                Dim created = New VelratoBranchProfileRecord With {
+                Dim created = New SilaBranchProfileRecord With {
                     .CompanyDatabase = profile.CompanyDatabase.Trim(),
                     .CompanyName = If(profile.CompanyName, String.Empty),
                     .Server = profile.Server.Trim(),
@@ -142,7 +142,7 @@ Public NotInheritable Class VelratoBranchProfileStore
         End SyncLock
     End Sub
 
-    Friend Shared Sub RememberIdentity(companyDatabase As String, identity As VelratoBranchRememberedIdentity)
+    Friend Shared Sub RememberIdentity(companyDatabase As String, identity As SilaBranchRememberedIdentity)
         If identity Is Nothing OrElse identity.IdentityCapturedTicks <= 0 OrElse String.IsNullOrWhiteSpace(companyDatabase) Then Return
         Dim currentDb As String = companyDatabase
         SyncLock Gate
@@ -223,7 +223,7 @@ Public NotInheritable Class VelratoBranchProfileStore
                 If unreadable OrElse records.Count = 0 Then
                     File.Delete(FilePath)
                     _state = 1
-                    _items = New List(Of VelratoBranchProfileRecord)()
+                    _items = New List(Of SilaBranchProfileRecord)()
                 Else
                     WriteFile(records)
                 End If
@@ -237,7 +237,7 @@ Public NotInheritable Class VelratoBranchProfileStore
             If Not File.Exists(FilePath) Then Return
             Using OpenWriter()
                 Dim records = ReadFileForWrite()
-                Dim existing As VelratoBranchProfileRecord = Nothing
+                Dim existing As SilaBranchProfileRecord = Nothing
                 For Each candidate In records
                     If String.Equals(candidate.CompanyDatabase, companyDatabase.Trim(), StringComparison.OrdinalIgnoreCase) Then
                         existing = candidate
@@ -250,10 +250,10 @@ Public NotInheritable Class VelratoBranchProfileStore
         End SyncLock
     End Sub
 
-    Private Shared Function ToProfile([record] As VelratoBranchProfileRecord) As VelratoBranchLocalProfile
-        Dim remembered = New VelratoBranchRememberedIdentity()
+    Private Shared Function ToProfile([record] As SilaBranchProfileRecord) As SilaBranchLocalProfile
+        Dim remembered = New SilaBranchRememberedIdentity()
         [record].CopyIdentityTo(remembered)
-        Return New VelratoBranchLocalProfile With {
+        Return New SilaBranchLocalProfile With {
             .RememberedIdentity = remembered,
             .CompanyDatabase = [record].CompanyDatabase,
             .CompanyName = [record].CompanyName,
@@ -288,7 +288,7 @@ Public NotInheritable Class VelratoBranchProfileStore
 
         If Not File.Exists(path) Then
             _state = 1
-            _items = New List(Of VelratoBranchProfileRecord)()
+            _items = New List(Of SilaBranchProfileRecord)()
             Return
         End If
 
@@ -298,16 +298,16 @@ Public NotInheritable Class VelratoBranchProfileStore
             _state = 2
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             Trace.WriteLine("Branch profile unreadable: " & ex.GetType().Name)
-            _items = New List(Of VelratoBranchProfileRecord)()
+            _items = New List(Of SilaBranchProfileRecord)()
             _state = 1
         End Try
     End Sub
 
-    Private Shared Function ReadFile(path As String) As List(Of VelratoBranchProfileRecord)
+    Private Shared Function ReadFile(path As String) As List(Of SilaBranchProfileRecord)
         Dim json As Byte() = ProtectedData.Unprotect(File.ReadAllBytes(path), Entropy, DataProtectionScope.LocalMachine)
         Using stream As New MemoryStream(json)
             Dim box = TryCast(New DataContractJsonSerializer(GetType(VelratoBranchProfileFile)).ReadObject(stream), VelratoBranchProfileFile)
-            If box Is Nothing OrElse box.Items Is Nothing Then Return New List(Of VelratoBranchProfileRecord)()
+            If box Is Nothing OrElse box.Items Is Nothing Then Return New List(Of SilaBranchProfileRecord)()
             box.Items.RemoveAll(Function(r) r Is Nothing OrElse String.IsNullOrWhiteSpace(r.CompanyDatabase))
             Return box.Items
         End Using
@@ -326,14 +326,14 @@ Public NotInheritable Class VelratoBranchProfileStore
         Loop
     End Function
 
-    Private Shared Function ReadFileForWrite() As List(Of VelratoBranchProfileRecord)
-        If Not File.Exists(FilePath) Then Return New List(Of VelratoBranchProfileRecord)()
+    Private Shared Function ReadFileForWrite() As List(Of SilaBranchProfileRecord)
+        If Not File.Exists(FilePath) Then Return New List(Of SilaBranchProfileRecord)()
         Return ReadFile(FilePath)
     End Function
 
-    Private Shared Function ReadFileForReplace(Optional ByRef unreadable As Boolean = Nothing) As List(Of VelratoBranchProfileRecord)
+    Private Shared Function ReadFileForReplace(Optional ByRef unreadable As Boolean = Nothing) As List(Of SilaBranchProfileRecord)
         unreadable = False
-        If Not File.Exists(FilePath) Then Return New List(Of VelratoBranchProfileRecord)()
+        If Not File.Exists(FilePath) Then Return New List(Of SilaBranchProfileRecord)()
         Try
             Return ReadFile(FilePath)
         Catch ex As Exception When TypeOf ex Is CryptographicException OrElse
@@ -341,11 +341,11 @@ Public NotInheritable Class VelratoBranchProfileStore
                                    TypeOf ex Is Xml.XmlException
             Trace.WriteLine("Branch profile unreadable, replacing it: " & ex.GetType().Name)
             unreadable = True
-            Return New List(Of VelratoBranchProfileRecord)()
+            Return New List(Of SilaBranchProfileRecord)()
         End Try
     End Function
 
-    Private Shared Sub WriteFile(items As List(Of VelratoBranchProfileRecord))
+    Private Shared Sub WriteFile(items As List(Of SilaBranchProfileRecord))
         EnsureFolder(Root)
         Dim json As Byte()
         Using stream As New MemoryStream()

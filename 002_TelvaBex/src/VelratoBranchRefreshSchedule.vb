@@ -40,27 +40,27 @@ Public NotInheritable Class VelratoBranchRefreshSchedule
     '''   and waits for any pending retry time;
     ''' - then: on return from offline, in the nightly window (local time) at most
     '''   once per day, or every few hours when the last refresh was fast.</summary>
-    Public Shared Function Decide(state As VelratoBranchRefreshState, nowUtc As Date, nowLocal As Date, outboxSettled As Boolean, companyReachable As Boolean, demand As Boolean) As VelratoBranchRefreshTrigger
+    Public Shared Function Decide(state As VelratoBranchRefreshState, nowUtc As Date, nowLocal As Date, outboxSettled As Boolean, companyReachable As Boolean, demand As Boolean) As SilaBranchRefreshTrigger
         ' Demand skips the reachability, outbox and retry-time checks below.
-        If demand Then Return VelratoBranchRefreshTrigger.OnDemand
-        If Not companyReachable OrElse Not outboxSettled Then Return VelratoBranchRefreshTrigger.None
-        If state.NextTryUtc IsNot Nothing AndAlso nowUtc < state.NextTryUtc Then Return VelratoBranchRefreshTrigger.None
+        If demand Then Return SilaBranchRefreshTrigger.OnDemand
+        If Not companyReachable OrElse Not outboxSettled Then Return SilaBranchRefreshTrigger.None
+        If state.NextTryUtc IsNot Nothing AndAlso nowUtc < state.NextTryUtc Then Return SilaBranchRefreshTrigger.None
         ' ReturnPending survives failures and waiting; only done or no_right clear it.
-        If state.ReturnPending Then Return VelratoBranchRefreshTrigger.Returned
+        If state.ReturnPending Then Return SilaBranchRefreshTrigger.Returned
         Dim hour = nowLocal.Hour
         If hour >= NightStartHour AndAlso hour < NightEndHour Then
             ' Example: at 03:20 local the slot is 01:00 today. A success at 23:00 yesterday is
             ' older, so Nightly fires, and the next success after 01:00 stops it.
             Dim slotLocal As Date = nowLocal.Date.AddHours(NightStartHour)
             Dim successLocal As Date = If(state.LastSuccessUtc.HasValue, state.LastSuccessUtc.Value.ToLocalTime(), Date.MinValue)
-            If state.LastSuccessUtc Is Nothing OrElse successLocal < slotLocal Then Return VelratoBranchRefreshTrigger.Nightly
+            If state.LastSuccessUtc Is Nothing OrElse successLocal < slotLocal Then Return SilaBranchRefreshTrigger.Nightly
         End If
         ' Only a last refresh shorter than five minutes repeats every three hours. After a slower
         ' one, only the night window or a return triggers a refresh.
         If state.LastSuccessUtc IsNot Nothing AndAlso state.LastDuration < FastRefresh AndAlso nowUtc - state.LastSuccessUtc >= PeriodicEvery Then
-            Return VelratoBranchRefreshTrigger.Periodic
+            Return SilaBranchRefreshTrigger.Periodic
         End If
-        Return VelratoBranchRefreshTrigger.None
+        Return SilaBranchRefreshTrigger.None
     End Function
 
     ''' <summary>Lands one refresh attempt on the state. done records the success;

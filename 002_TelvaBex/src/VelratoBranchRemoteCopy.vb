@@ -38,7 +38,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
     Public Const RequestedLine As String = "طُلب تحديث النسخة المحلية، وتقوم به «خدمات سيلا» في الخلفية خلال دقيقة."
     Public Const NoServiceLine As String = "تعذر تحديث بيانات الشركة على هذا الجهاز: «خدمات سيلا» لا تعمل لهذه الشركة. اطلب من فني سيلا تشغيلها ثم اضغط «مزامنة»."
 
-    Public Shared ServiceProbe As Func(Of VelratoBranchLocalProfile, Boolean)
+    Public Shared ServiceProbe As Func(Of SilaBranchLocalProfile, Boolean)
 
     Public Const CloudDeviceRefusedLine As String = "لم تعد السحابة تقبل هذا الجهاز لتحديث النسخة المحلية؛ أعد «جهّز هذا الجهاز للعمل دون اتصال» وهو متصل بالشركة."
     Public Const CloudTooSoonLine As String = "حُدّثت نسخة الفرع قبل قليل؛ يُعاد التحديث تلقائيًا بعد مرور ساعتين على آخر نسخة."
@@ -184,7 +184,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
     End Function
 
-    Public Shared Function PullAndRefresh(companyCs As String, localProfile As VelratoBranchLocalProfile, progress As IProgress(Of String), token As CancellationToken) As VelratoBranchRemoteCopyResult
+    Public Shared Function PullAndRefresh(companyCs As String, localProfile As SilaBranchLocalProfile, progress As IProgress(Of String), token As CancellationToken) As VelratoBranchRemoteCopyResult
 
         Dim clock As Stopwatch = Stopwatch.StartNew()
         Dim result As VelratoBranchRemoteCopyResult = New VelratoBranchRemoteCopyResult()
@@ -306,7 +306,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
     End Function
 
-    Friend Shared Function RefreshFromLocalFiles(result As VelratoBranchRemoteCopyResult, localProfile As VelratoBranchLocalProfile, localCs As String, files As List(Of String), exists As Boolean, previous As VelratoBranchSeedState, mailboxSnapshot As Boolean, noteCompanyCs As String, progress As IProgress(Of String)) As VelratoBranchRemoteCopyResult
+    Friend Shared Function RefreshFromLocalFiles(result As VelratoBranchRemoteCopyResult, localProfile As SilaBranchLocalProfile, localCs As String, files As List(Of String), exists As Boolean, previous As VelratoBranchSeedState, mailboxSnapshot As Boolean, noteCompanyCs As String, progress As IProgress(Of String)) As VelratoBranchRemoteCopyResult
 
         ' files must hold at least one path. files(0) is the main backup and the rest are extra
         ' stripes.
@@ -350,7 +350,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
         seedOptions.Progress = Sub(text) Say(progress, text)
 
-        Dim answer As VelratoBranchSeedResult = If(exists, VelratoBranchSeedService.Refresh(seedOptions), VelratoBranchSeedService.Seed(seedOptions))
+        Dim answer As SilaBranchSeedResult = If(exists, VelratoBranchSeedService.Refresh(seedOptions), VelratoBranchSeedService.Seed(seedOptions))
 
         ' Seeded reflects seed versus refresh even when the operation failed.
         result.Seeded = Not exists
@@ -362,7 +362,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
         End If
 
         result.Status = "done"
-        result.Code = VelratoBranchSeedCode.Ok
+        result.Code = SilaBranchSeedCode.Ok
         result.Line = If(exists, DoneLine, SeededLine)
 
         Dim whenUtc = DateTime.UtcNow
@@ -418,7 +418,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
     End Function
 
-    Private Shared Function FromSeed(result As VelratoBranchRemoteCopyResult, answer As VelratoBranchSeedResult) As VelratoBranchRemoteCopyResult
+    Private Shared Function FromSeed(result As VelratoBranchRemoteCopyResult, answer As SilaBranchSeedResult) As VelratoBranchRemoteCopyResult
 
         result.Code = answer.Code
         result.Line = answer.Message
@@ -426,7 +426,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
         ' Missing, Incompatible and Ahead mean "try later"; every other seed code is a failure.
         Select Case answer.Code
-            Case VelratoBranchSeedCode.Missing, VelratoBranchSeedCode.Incompatible, VelratoBranchSeedCode.Ahead
+            Case SilaBranchSeedCode.Missing, SilaBranchSeedCode.Incompatible, SilaBranchSeedCode.Ahead
                 result.Status = "waiting"
 
             Case Else
@@ -456,7 +456,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
     End Function
 
-    Public Shared Function MaintenanceConnection(profile As VelratoBranchLocalProfile) As String
+    Public Shared Function MaintenanceConnection(profile As SilaBranchLocalProfile) As String
 
         Dim agent = profile.ConnectionString(15)
 
@@ -565,7 +565,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
     End Function
 
-    Private Shared Function RequestFlagPath(profile As VelratoBranchLocalProfile) As String
+    Private Shared Function RequestFlagPath(profile As SilaBranchLocalProfile) As String
 
         ' The same company and database pair, in any letter case, always maps to the same flag
         ' file.
@@ -576,7 +576,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
         Return Path.Combine(VelratoBranchMachineStore.Root(), "refresh-now-" & salt & ".flag")
     End Function
 
-    Public Shared Function RequestRefreshByService(profile As VelratoBranchLocalProfile) As Boolean
+    Public Shared Function RequestRefreshByService(profile As SilaBranchLocalProfile) As Boolean
 
         Try
 
@@ -600,7 +600,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
     End Function
 
-    Public Shared Function TakeRefreshRequest(profile As VelratoBranchLocalProfile) As Boolean
+    Public Shared Function TakeRefreshRequest(profile As SilaBranchLocalProfile) As Boolean
 
         Try
 
@@ -626,7 +626,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
     End Function
 
-    Public Shared Function ServiceServes(profile As VelratoBranchLocalProfile) As Boolean
+    Public Shared Function ServiceServes(profile As SilaBranchLocalProfile) As Boolean
 
         Dim probe = ServiceProbe
 
@@ -661,7 +661,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
     End Function
 
-    Friend Shared Function PrepareWorkFolder(localMaster As SqlConnection, profile As VelratoBranchLocalProfile) As String
+    Friend Shared Function PrepareWorkFolder(localMaster As SqlConnection, profile As SilaBranchLocalProfile) As String
 
         Dim baseFolder As String = If(String.IsNullOrWhiteSpace(WorkFolderOverride), Path.Combine(VelratoBranchMachineStore.BaseFolder(), "Pull"), WorkFolderOverride)
         Dim identity As String = Environment.UserDomainName & "\" & Environment.UserName
@@ -780,7 +780,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
         Return "N'" & text.Replace("'", "''") & "'"
     End Function
 
-    Private Shared Function PullFromCompany(companyCs As String, profile As VelratoBranchLocalProfile, workFolder As String, progress As IProgress(Of String), token As CancellationToken, result As VelratoBranchRemoteCopyResult) As List(Of String)
+    Private Shared Function PullFromCompany(companyCs As String, profile As SilaBranchLocalProfile, workFolder As String, progress As IProgress(Of String), token As CancellationToken, result As VelratoBranchRemoteCopyResult) As List(Of String)
 
         Dim source As String = New SqlConnectionStringBuilder(companyCs).InitialCatalog
 
@@ -1178,7 +1178,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
         Return TimeSpan.FromSeconds(table(Math.Min(Math.Max(attempt, 0), table.Length - 1)))
     End Function
 
-    Private Shared Function PullFromCloud(cloud As VelratoBranchCloudDeviceData, profile As VelratoBranchLocalProfile, workFolder As String, progress As IProgress(Of String), token As CancellationToken, result As VelratoBranchRemoteCopyResult) As List(Of String)
+    Private Shared Function PullFromCloud(cloud As VelratoBranchCloudDeviceData, profile As SilaBranchLocalProfile, workFolder As String, progress As IProgress(Of String), token As CancellationToken, result As VelratoBranchRemoteCopyResult) As List(Of String)
         Try
             ' This runs on the thread pool so the blocking wait does not resume on the calling UI
             ' thread's context.
@@ -1462,7 +1462,7 @@ Partial Public NotInheritable Class VelratoBranchRemoteCopy
 
     Private Shared Async Function RegisterCloudDeviceAsync(companyDatabase As String, branchId As Long, token As CancellationToken) As Task(Of VelratoBranchCloudDeviceData)
 
-        Dim company As VelratoCloudCompany = VelratoCloudRuntime.Profile.Companies.SingleOrDefault(
+        Dim company As SilaCloudCompany = VelratoCloudRuntime.Profile.Companies.SingleOrDefault(
             Function(c) String.Equals(c.DatabaseName, companyDatabase, StringComparison.OrdinalIgnoreCase))
 
         ' Companies are matched by database name, ignoring case. SingleOrDefault throws if two

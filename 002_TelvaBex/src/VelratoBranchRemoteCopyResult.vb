@@ -8,7 +8,7 @@ Public NotInheritable Class VelratoBranchRemoteCopyResult
     Public Property Status() As String = "failed"
     Public Property Line() As String = String.Empty
     Public Property Detail() As String = String.Empty
-    Public Property Code() As VelratoBranchSeedCode = VelratoBranchSeedCode.Failed
+    Public Property Code() As SilaBranchSeedCode = SilaBranchSeedCode.Failed
     ''' <summary>
     ''' Stays zero until set.
     ''' </summary>

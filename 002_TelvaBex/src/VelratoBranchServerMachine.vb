@@ -25,7 +25,7 @@ Public NotInheritable Class VelratoBranchServerMachine
     Public Const MinimumMajorVersion As Integer = 13
 
     ''' <summary> نقطة الوصول إلى الجهاز - قابلة للإحلال في الاختبارات </summary>
-    Public Shared Property Probe As IVelratoBranchMachineProbe = New RealProbe()
+    Public Shared Property Probe As ISilaBranchMachineProbe = New RealProbe()
 
     ''' <summary>
     ''' All members are shared; no instances.
@@ -173,7 +173,7 @@ Public NotInheritable Class VelratoBranchServerMachine
 
     ''' <summary> يفحص الجهاز ويعيد تقرير جاهزيته ليكون خادم الفرع </summary>
     Public Shared Function Check(serverConnectionString As String,
-                                 Optional backup As VelratoBranchBackupInfo = Nothing,
+                                 Optional backup As SilaBranchBackupInfo = Nothing,
                                  Optional backupFileBytes As Long = 0) As VelratoBranchMachineReport
         Return Evaluate(ReadFacts(serverConnectionString),
             If(backup Is Nothing, 0, backup.SqlMajor),
@@ -442,7 +442,7 @@ Public NotInheritable Class VelratoBranchServerMachine
     End Function
 
     ''' <summary> ينفذ خطة تجهيز واحدة ثم ينظف ملفاتها المؤقتة </summary>
-    Public Shared Function Prepare(plan As VelratoBranchPreparePlan, runner As IVelratoBranchElevatedRunner,
+    Public Shared Function Prepare(plan As VelratoBranchPreparePlan, runner As ISilaBranchElevatedRunner,
                                    Optional timeoutMilliseconds As Integer = 45 * 60 * 1000) As VelratoBranchPrepareResult
         Dim result As New VelratoBranchPrepareResult()
         ' Checked before any temp folder is made.
@@ -488,11 +488,11 @@ Public NotInheritable Class VelratoBranchServerMachine
 
     ''' <summary> القراءة الحقيقية للجهاز </summary>
     Private NotInheritable Class RealProbe
-        Implements IVelratoBranchMachineProbe
+        Implements ISilaBranchMachineProbe
 
         Private Const InstanceNames As String = "SOFTWARE\Microsoft\Microsoft SQL Server\Instance Names\SQL"
 
-        Public Function ListInstances() As List(Of VelratoBranchSqlInstance) Implements IVelratoBranchMachineProbe.ListInstances
+        Public Function ListInstances() As List(Of VelratoBranchSqlInstance) Implements ISilaBranchMachineProbe.ListInstances
             Dim list As New List(Of VelratoBranchSqlInstance)()
             ' The 64-bit view is read first, so its entry wins when both views list the same
             ' name. Duplicates are matched ignoring case.
@@ -525,7 +525,7 @@ Public NotInheritable Class VelratoBranchServerMachine
             Return list
         End Function
 
-        Public Function FirewallRuleExists(ruleName As String) As Boolean? Implements IVelratoBranchMachineProbe.FirewallRuleExists
+        Public Function FirewallRuleExists(ruleName As String) As Boolean? Implements ISilaBranchMachineProbe.FirewallRuleExists
             Try
                 Dim psi As New ProcessStartInfo(Path.Combine(Environment.SystemDirectory, "netsh.exe"),
                     BuildFirewallShowArguments()) With {
@@ -547,13 +547,13 @@ Public NotInheritable Class VelratoBranchServerMachine
 
     ''' <summary> يشغّل برنامجًا بصلاحيات المسؤول عبر UAC وينتظر انتهاءه </summary>
     Public NotInheritable Class RunAsRunner
-        Implements IVelratoBranchElevatedRunner
+        Implements ISilaBranchElevatedRunner
 
         Public Property OwnerHandle As IntPtr = IntPtr.Zero
 
         ''' <summary> يعيد رمز خروج البرنامج، أو 1223 إن رُفض إذن UAC، أو -2 عند انتهاء المهلة، أو -1 عند الفشل </summary>
         Public Function Run(fileName As String, arguments As String,
-                            timeoutMilliseconds As Integer) As Integer Implements IVelratoBranchElevatedRunner.Run
+                            timeoutMilliseconds As Integer) As Integer Implements ISilaBranchElevatedRunner.Run
             Try
                 If Not File.Exists(fileName) Then
                     Trace.WriteLine("Branch elevated start: program not found")

@@ -117,7 +117,7 @@ Public NotInheritable Class VelratoBranchUpdate
         Return sb.ToString()
     End Function
 
-    Public Shared Function ShareFolder(runner As IVelratoBranchElevatedRunner,
+    Public Shared Function ShareFolder(runner As ISilaBranchElevatedRunner,
                                        folder As String,
                                        Optional timeoutMilliseconds As Integer = 120000) As Integer
         ' Any nonzero result, including -1 for "not run", counts as failure in PlaceOffer.
@@ -148,7 +148,7 @@ Public NotInheritable Class VelratoBranchUpdate
                                       setupPath As String,
                                       programVersion As String,
                                       machineName As String,
-                                      runner As IVelratoBranchElevatedRunner,
+                                      runner As ISilaBranchElevatedRunner,
                                       ByRef message As String) As Boolean
         message = String.Empty
         Dim reason As String = String.Empty

@@ -37,9 +37,9 @@ Public NotInheritable Class VelratoBranchSync
 
     ''' <summary>Tests substitute the upload, the pending count and the
     ''' refresh, so the whole sequence runs without I/O.</summary>
-    Public Shared SendOverride As Func(Of String, VelratoBranchOutboxSendResult)
-    Public Shared PendingOverride As Func(Of VelratoBranchLocalProfile, Long)
-    Public Shared RefreshOverride As Func(Of VelratoBranchLocalProfile, VelratoBranchRemoteCopyResult)
+    Public Shared SendOverride As Func(Of String, SilaBranchOutboxSendResult)
+    Public Shared PendingOverride As Func(Of SilaBranchLocalProfile, Long)
+    Public Shared RefreshOverride As Func(Of SilaBranchLocalProfile, VelratoBranchRemoteCopyResult)
 
     ''' <summary>Tests pin the clock.</summary>
     Public Shared ClockUtc As Func(Of Date)
@@ -62,7 +62,7 @@ Public NotInheritable Class VelratoBranchSync
     ''' <summary>The company whose state the top line names.</summary>
     Public Shared Function CurrentCompanyKey() As String
         ' With no active local copy, the key falls back to DataBaseName.
-        Dim local As VelratoBranchLocalProfile = VelratoConnectionSettings.LocalCopy
+        Dim local As SilaBranchLocalProfile = VelratoConnectionSettings.LocalCopy
         If local Is Nothing Then
             Return Convert.ToString(DataBaseName, Globalization.CultureInfo.InvariantCulture)
         End If
@@ -74,7 +74,7 @@ Public NotInheritable Class VelratoBranchSync
     Public Shared Function IsAlwaysLocal(companyDatabase As String) As Boolean
         ' HasAny is checked first so TryLoad is not called when no profile is stored.
         If String.IsNullOrWhiteSpace(companyDatabase) OrElse Not VelratoBranchProfileStore.HasAny() Then Return False
-        Dim profile As VelratoBranchLocalProfile = VelratoBranchProfileStore.TryLoad(companyDatabase)
+        Dim profile As SilaBranchLocalProfile = VelratoBranchProfileStore.TryLoad(companyDatabase)
         Return profile IsNot Nothing AndAlso profile.AlwaysLocal
     End Function
 
@@ -129,7 +129,7 @@ Public NotInheritable Class VelratoBranchSync
     End Sub
 
     ''' <summary>The whole daily sequence; one run at a time per process.</summary>
-    Public Shared Function Run(profile As VelratoBranchLocalProfile, session As VelratoBranchSyncSession, progress As Action(Of String)) As VelratoBranchSyncResult
+    Public Shared Function Run(profile As SilaBranchLocalProfile, session As VelratoBranchSyncSession, progress As Action(Of String)) As VelratoBranchSyncResult
         Dim result As New VelratoBranchSyncResult()
         If profile Is Nothing Then
             result.Status = "nocopy"
@@ -160,7 +160,7 @@ Public NotInheritable Class VelratoBranchSync
         End Try
     End Function
 
-    Private Shared Function RunCore(profile As VelratoBranchLocalProfile, session As VelratoBranchSyncSession, progress As Action(Of String), result As VelratoBranchSyncResult) As VelratoBranchSyncResult
+    Private Shared Function RunCore(profile As SilaBranchLocalProfile, session As VelratoBranchSyncSession, progress As Action(Of String), result As VelratoBranchSyncResult) As VelratoBranchSyncResult
         Say(progress, ProgressSending)
         Dim localCs As String = profile.ConnectionString(30)
         If SendOverride Is Nothing Then
@@ -168,14 +168,14 @@ Public NotInheritable Class VelratoBranchSync
             ' sequence does no I/O.
             VelratoBranchOutbox.RetryRefused(localCs)
         End If
-        Dim sent As VelratoBranchOutboxSendResult = If(SendOverride IsNot Nothing, SendOverride.Invoke(localCs), VelratoBranchOutboxUpload.SendNowInteractive(localCs))
+        Dim sent As SilaBranchOutboxSendResult = If(SendOverride IsNot Nothing, SendOverride.Invoke(localCs), VelratoBranchOutboxUpload.SendNowInteractive(localCs))
         If SendOverride Is Nothing AndAlso sent IsNot Nothing Then
             If sent.Status = "ok" OrElse sent.Status = "nothing" Then
                 ' A second send happens only when the first reported failures and RetryRefused
                 ' requeued at least one document. The first result is kept if the second pass
                 ' returns Nothing.
                 If sent.Failed > 0 AndAlso VelratoBranchOutbox.RetryRefused(localCs) > 0 Then
-                    Dim again As VelratoBranchOutboxSendResult = VelratoBranchOutboxUpload.SendNowInteractive(localCs)
+                    Dim again As SilaBranchOutboxSendResult = VelratoBranchOutboxUpload.SendNowInteractive(localCs)
                     If again IsNot Nothing Then
                         sent = again
                     End If
@@ -275,7 +275,7 @@ Public NotInheritable Class VelratoBranchSync
     End Function
 
     ''' <summary>Nothing when the mailbox cannot carry this sync either.</summary>
-    Private Shared Function TryMailbox(profile As VelratoBranchLocalProfile, session As VelratoBranchSyncSession, progress As Action(Of String), localCs As String, result As VelratoBranchSyncResult) As VelratoBranchSyncResult
+    Private Shared Function TryMailbox(profile As SilaBranchLocalProfile, session As VelratoBranchSyncSession, progress As Action(Of String), localCs As String, result As VelratoBranchSyncResult) As VelratoBranchSyncResult
         Dim mailbox As VelratoBranchMailboxResult
         Try
             mailbox = VelratoBranchMailboxTransport.Run(profile, localCs, True, New DirectProgress(progress), Threading.CancellationToken.None, session)
@@ -328,11 +328,11 @@ Public NotInheritable Class VelratoBranchSync
                 result.Refreshed = True
                 result.Line = "تمت المزامنة: " & prefix & "، وبيانات الشركة حتى " & ClockText(CurrentUtc()) & "."
             Case "waiting"
-                If refresh.Code = VelratoBranchSeedCode.SessionsOpen Then
+                If refresh.Code = SilaBranchSeedCode.SessionsOpen Then
                     result.Line = prefix & "، وتحديث بيانات الشركة ينتظر إغلاق البرنامج على الأجهزة الأخرى."
-                ElseIf refresh.Code = VelratoBranchSeedCode.SessionsUnknown Then
+                ElseIf refresh.Code = SilaBranchSeedCode.SessionsUnknown Then
                     result.Line = prefix & "، وتعذر التأكد من إغلاق البرنامج على الأجهزة الأخرى، فلم تُحدَّث بيانات الشركة."
-                ElseIf refresh.Code = VelratoBranchSeedCode.PendingDocuments Then
+                ElseIf refresh.Code = SilaBranchSeedCode.PendingDocuments Then
                     result.Line = prefix & "، وبقي مستندات لم تصل إلى الشركة بعد، فلم تُحدَّث بيانات الشركة. أعد المزامنة بعد لحظات."
                 Else
                     result.Line = prefix & "، وتحديث بيانات الشركة طُلب من «خدمات سيلا» وسيتم عند إغلاق البرنامج."
@@ -377,7 +377,7 @@ Public NotInheritable Class VelratoBranchSync
     ''' </summary>
     Public Shared Async Function DirectOpenAsync(companyDatabase As String) As Task(Of VelratoBranchDirectOpen)
         If String.IsNullOrWhiteSpace(companyDatabase) OrElse Not VelratoBranchProfileStore.HasAny() Then Return Nothing
-        Dim profile As VelratoBranchLocalProfile = VelratoBranchProfileStore.TryLoad(companyDatabase)
+        Dim profile As SilaBranchLocalProfile = VelratoBranchProfileStore.TryLoad(companyDatabase)
         If profile Is Nothing OrElse Not profile.AlwaysLocal Then Return Nothing
         ' The probe runs on the thread pool. ConfigureAwait(False) means the continuation does not
         ' need the UI thread.
@@ -390,7 +390,7 @@ Public NotInheritable Class VelratoBranchSync
     ''' shared connection after it.</summary>
     Public Shared Async Function RunWithSessionAsync(owner As Form, keep As Form, progress As Action(Of String)) As Task(Of VelratoBranchSyncResult)
         ' When this is Nothing, Run answers "nocopy" and no session is built.
-        Dim ownLocal As VelratoBranchLocalProfile = VelratoBranchProfileStore.TryLoad(CurrentCompanyKey())
+        Dim ownLocal As SilaBranchLocalProfile = VelratoBranchProfileStore.TryLoad(CurrentCompanyKey())
         Dim session As VelratoBranchSyncSession = Nothing
         ' One session for the whole press: the close is asked once and the
         ' shared SQL connection comes back once, after the refresh.

@@ -2,12 +2,12 @@ Imports System.Globalization
 Imports System.Text
 
 Public NotInheritable Class VelratoBusinessMetricsCatalog
-    Private Shared ReadOnly _definitions As Dictionary(Of String, VelratoMetricDefinition) = BuildDefinitions()
+    Private Shared ReadOnly _definitions As Dictionary(Of String, SilaMetricDefinition) = BuildDefinitions()
 
     Private Sub New()
     End Sub
 
-    Public Shared Function GetDefinition(name As String) As VelratoMetricDefinition
+    Public Shared Function GetDefinition(name As String) As SilaMetricDefinition
         Dim cleanName = (If(name, "")).Trim().ToLowerInvariant()
         If cleanName = "" OrElse Not _definitions.ContainsKey(cleanName) Then Return Nothing
         Return _definitions(cleanName)
@@ -160,8 +160,8 @@ Public NotInheritable Class VelratoBusinessMetricsCatalog
         Return builder.ToString().TrimEnd()
     End Function
 
-    Private Shared Function BuildDefinitions() As Dictionary(Of String, VelratoMetricDefinition)
-        Dim d As New Dictionary(Of String, VelratoMetricDefinition)(StringComparer.OrdinalIgnoreCase)
+    Private Shared Function BuildDefinitions() As Dictionary(Of String, SilaMetricDefinition)
+        Dim d As New Dictionary(Of String, SilaMetricDefinition)(StringComparer.OrdinalIgnoreCase)
         AddDefinition(d, "total_sales_value", "sales", "aggregate", "summary", "Official VELRATO sales total based on line totals from TblFatoraHaraka with TblFatora header filters.", New String() {"اجمالي المبيعات", "إجمالي المبيعات", "قيمة المبيعات", "مجموع المبيعات", "total sales", "sales total"})
         AddDefinition(d, "sales_invoice_count", "sales", "count", "summary", "Count distinct sales invoices by TblFatora.FatoraID.", New String() {"عدد فواتير المبيعات", "عدد المبيعات", "sales count", "invoice count"})
         AddDefinition(d, "sales_lines", "sales", "detail", "detail", "Detailed sales lines from ViewFatora.", New String() {"تفاصيل المبيعات", "حركة المبيعات", "بنود المبيعات", "sales lines"})
@@ -208,8 +208,8 @@ Public NotInheritable Class VelratoBusinessMetricsCatalog
         Return d
     End Function
 
-    Private Shared Sub AddDefinition(target As Dictionary(Of String, VelratoMetricDefinition), name As String, domain As String, defaultAction As String, defaultDetailLevel As String, description As String, synonyms As String())
-        target(name) = New VelratoMetricDefinition With {
+    Private Shared Sub AddDefinition(target As Dictionary(Of String, SilaMetricDefinition), name As String, domain As String, defaultAction As String, defaultDetailLevel As String, description As String, synonyms As String())
+        target(name) = New SilaMetricDefinition With {
             .Name = name,
             .Domain = domain,
             .DefaultAction = defaultAction,

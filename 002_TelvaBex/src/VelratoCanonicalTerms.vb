@@ -241,14 +241,14 @@ Public NotInheritable Class VelratoCostCenterResolver
     Private Sub New()
     End Sub
 
-    Public Shared Function Resolve(ByVal costCenterRef As VelratoEntityRef, Optional ByVal logContext As VelratoAiLogContext = Nothing) As VelratoEntityResolutionResult
+    Public Shared Function Resolve(ByVal costCenterRef As VelratoEntityRef, Optional ByVal logContext As SilaAiLogContext = Nothing) As SilaEntityResolutionResult
         Dim searchText As String = ""
         If costCenterRef IsNot Nothing Then
             searchText = If(costCenterRef.Text, "")
             If searchText = "" Then searchText = If(costCenterRef.Name, "")
         End If
 
-        Dim result As New VelratoEntityResolutionResult("cost_center", searchText)
+        Dim result As New SilaEntityResolutionResult("cost_center", searchText)
         If String.IsNullOrWhiteSpace(searchText) Then Return result
 
         ' @term is the trimmed raw text, not normalised, so spelling variants such as "ة"/"ه" fall
@@ -302,7 +302,7 @@ Public NotInheritable Class VelratoCostCenterResolver
         Return result
     End Function
 
-    Public Shared Function LookupById(ByVal costCenterId As Integer, Optional ByVal logContext As VelratoAiLogContext = Nothing) As VelratoEntityRef
+    Public Shared Function LookupById(ByVal costCenterId As Integer, Optional ByVal logContext As SilaAiLogContext = Nothing) As VelratoEntityRef
         If costCenterId <= 0 Then Return Nothing
         Dim dt As DataTable = VelratoSqlExecutor.ExecuteLookup("SELECT TOP 1" & vbCr & vbLf &
                           "  TreeCostID," & vbCr & vbLf &
@@ -323,7 +323,7 @@ Public NotInheritable Class VelratoCostCenterResolver
         Return BuildEntity(dt.Rows(0), "picked")
     End Function
 
-    Private Shared Function SearchApproximateCostCenters(ByVal term As String, ByVal logContext As VelratoAiLogContext) As DataTable
+    Private Shared Function SearchApproximateCostCenters(ByVal term As String, ByVal logContext As SilaAiLogContext) As DataTable
         ' Only the first 200 rows by name, before permission filtering, are candidates; a cost
         ' center outside them is never suggested.
         Dim allRows As DataTable = VelratoSqlExecutor.ExecuteLookup("SELECT TOP 200" & vbCr & vbLf &

@@ -12,7 +12,7 @@ Public NotInheritable Class VelratoCashFlowService
 
     Private Class MappingInfo
         Public Property TreeID As Long
-        Public Property ActivityCode As VelratoCashFlowActivityCode
+        Public Property ActivityCode As SilaCashFlowActivityCode
         Public Property LineCaption As String
         Public Property DisplayOrder As Integer
         Public Property EditUser As Long
@@ -25,7 +25,7 @@ Public NotInheritable Class VelratoCashFlowService
     End Class
 
     Private Class LineSpec
-        Public Property Activity As VelratoCashFlowActivityCode
+        Public Property Activity As SilaCashFlowActivityCode
         Public Property Key As String
         Public Property Caption As String
         Public Property Sort As Integer
@@ -74,7 +74,7 @@ Public NotInheritable Class VelratoCashFlowService
 
     Private Class LineAccumulator
         Public Property LineKey As String
-        Public Property ActivityCode As VelratoCashFlowActivityCode
+        Public Property ActivityCode As SilaCashFlowActivityCode
         Public Property ActivityName As String
         Public Property SourceTreeID As Long
         Public Property LineCaption As String
@@ -100,30 +100,30 @@ Public NotInheritable Class VelratoCashFlowService
     ''' Unclassified.
     ''' </summary>
     Public Shared Function ActivityName(ByVal code As Integer) As String
-        Select Case CType(code, VelratoCashFlowActivityCode)
-            Case VelratoCashFlowActivityCode.CashEquivalent
+        Select Case CType(code, SilaCashFlowActivityCode)
+            Case SilaCashFlowActivityCode.CashEquivalent
                 Return "نقد وما في حكمه"
-            Case VelratoCashFlowActivityCode.Operating
+            Case SilaCashFlowActivityCode.Operating
                 Return "أنشطة تشغيلية"
-            Case VelratoCashFlowActivityCode.Investing
+            Case SilaCashFlowActivityCode.Investing
                 Return "أنشطة استثمارية"
-            Case VelratoCashFlowActivityCode.Financing
+            Case SilaCashFlowActivityCode.Financing
                 Return "أنشطة تمويلية"
-            Case VelratoCashFlowActivityCode.ExchangeEffect
+            Case SilaCashFlowActivityCode.ExchangeEffect
                 Return "أثر تغير أسعار الصرف"
             Case Else
                 Return "غير مصنف"
         End Select
     End Function
 
-    Public Shared Function ActivityCodeFromName(ByVal name As String) As VelratoCashFlowActivityCode
+    Public Shared Function ActivityCodeFromName(ByVal name As String) As SilaCashFlowActivityCode
         Select Case If(name, "").Trim()
-            Case "نقد وما في حكمه" : Return VelratoCashFlowActivityCode.CashEquivalent
-            Case "أنشطة تشغيلية" : Return VelratoCashFlowActivityCode.Operating
-            Case "أنشطة استثمارية" : Return VelratoCashFlowActivityCode.Investing
-            Case "أنشطة تمويلية" : Return VelratoCashFlowActivityCode.Financing
-            Case "أثر تغير أسعار الصرف" : Return VelratoCashFlowActivityCode.ExchangeEffect
-            Case Else : Return VelratoCashFlowActivityCode.Unclassified
+            Case "نقد وما في حكمه" : Return SilaCashFlowActivityCode.CashEquivalent
+            Case "أنشطة تشغيلية" : Return SilaCashFlowActivityCode.Operating
+            Case "أنشطة استثمارية" : Return SilaCashFlowActivityCode.Investing
+            Case "أنشطة تمويلية" : Return SilaCashFlowActivityCode.Financing
+            Case "أثر تغير أسعار الصرف" : Return SilaCashFlowActivityCode.ExchangeEffect
+            Case Else : Return SilaCashFlowActivityCode.Unclassified
         End Select
     End Function
 
@@ -179,11 +179,11 @@ Public NotInheritable Class VelratoCashFlowService
     ''' Upserts one row per account (TreeID is the primary key) and revives a soft-deleted row by
     ''' setting Del back to 0. Returns "" on success, otherwise a message.
     ''' </summary>
-    Public Shared Function SaveMapping(ByVal treeID As Long, ByVal activityCode As VelratoCashFlowActivityCode,
+    Public Shared Function SaveMapping(ByVal treeID As Long, ByVal activityCode As SilaCashFlowActivityCode,
                                        ByVal lineCaption As String,
                                        ByVal displayOrder As Integer) As String
         If treeID = 0 Then Return "لم يتم تحديد الحساب."
-        If activityCode = VelratoCashFlowActivityCode.Unclassified Then Return "اختر تصنيف التدفق النقدي."
+        If activityCode = SilaCashFlowActivityCode.Unclassified Then Return "اختر تصنيف التدفق النقدي."
         Dim schemaError = EnsureSchema()
         If schemaError <> "" Then Return schemaError
         Try
@@ -193,10 +193,10 @@ Public NotInheritable Class VelratoCashFlowService
             ' non-cash accounts.
             If ctx.CashFromPosition Then
                 Dim positionCash = ctx.CashSet.Contains(treeID)
-                If activityCode = VelratoCashFlowActivityCode.CashEquivalent AndAlso Not positionCash Then
+                If activityCode = SilaCashFlowActivityCode.CashEquivalent AndAlso Not positionCash Then
                     Return "هذا الحساب ليس نقدًا في قائمة المركز المالي، فلا يُصنَّف نقدًا هنا. لتغييره افتح القوائم المالية ← الإعدادات ← تصنيف الحسابات."
                 End If
-                If activityCode <> VelratoCashFlowActivityCode.CashEquivalent AndAlso positionCash Then
+                If activityCode <> SilaCashFlowActivityCode.CashEquivalent AndAlso positionCash Then
                     Return "هذا الحساب نقد في قائمة المركز المالي، فلا يُصنَّف نشاطًا آخر هنا. لتغييره افتح القوائم المالية ← الإعدادات ← تصنيف الحسابات."
                 End If
             End If
@@ -303,12 +303,12 @@ Public NotInheritable Class VelratoCashFlowService
         For Each item In ctx.Accounts.Values.OrderBy(Function(a) NormalizeTreeNumber(a.TreeNum)).ThenBy(Function(a) a.TreeID)
             Dim direct As MappingInfo = Nothing
             ctx.Manual.TryGetValue(item.TreeID, direct)
-            Dim activity As VelratoCashFlowActivityCode
+            Dim activity As SilaCashFlowActivityCode
             Dim caption As String
             Dim sourceTreeID As Long = 0
             Dim basis As String
             If ctx.CashSet.Contains(item.TreeID) Then
-                activity = VelratoCashFlowActivityCode.CashEquivalent
+                activity = SilaCashFlowActivityCode.CashEquivalent
                 caption = "النقد وما في حكمه"
                 basis = If(ctx.CashFromPosition, "نقدية في قائمة المركز المالي ولا تُصنَّف نشاطًا آخر", "تصنيف محفوظ")
             Else
@@ -325,11 +325,11 @@ Public NotInheritable Class VelratoCashFlowService
                     Dim spec = ResolveSpec(item.TreeID, False, ctx)
                     activity = spec.Activity
                     caption = SetupCaption(spec)
-                    basis = If(activity = VelratoCashFlowActivityCode.Unclassified, "غير مصنف: اختر تصنيفه يدويًا", "اقتراح تلقائي من تصنيف الحساب")
+                    basis = If(activity = SilaCashFlowActivityCode.Unclassified, "غير مصنف: اختر تصنيفه يدويًا", "اقتراح تلقائي من تصنيف الحساب")
                 End If
             End If
             result.Rows.Add(item.TreeID, item.TreeParentID, item.TreeNum, item.TreeName, item.TreeType,
-                            CInt(If(direct Is Nothing, VelratoCashFlowActivityCode.Unclassified, direct.ActivityCode)),
+                            CInt(If(direct Is Nothing, SilaCashFlowActivityCode.Unclassified, direct.ActivityCode)),
                             If(direct Is Nothing, "", ActivityName(CInt(direct.ActivityCode))),
                             CInt(activity), ActivityName(CInt(activity)), If(direct Is Nothing, "", direct.LineCaption),
                             caption, If(direct Is Nothing, 0, direct.DisplayOrder), sourceTreeID, basis)
@@ -356,7 +356,7 @@ Public NotInheritable Class VelratoCashFlowService
 
     Friend Shared Function Build(ByVal fromDate As Date, ByVal toDate As Date,
                                  ByVal connectionString As String,
-                                 ByVal scope As VelratoFinancialBranchReadScope) As VelratoCashFlowBuildResult
+                                 ByVal scope As SilaFinancialBranchReadScope) As VelratoCashFlowBuildResult
         If String.IsNullOrWhiteSpace(connectionString) Then
             Return VelratoCashFlowBuildResult.CreateValidation(
                 "لم يتم تحديد اتصال قاعدة البيانات لقائمة التدفقات النقدية للفرع.")
@@ -372,7 +372,7 @@ Public NotInheritable Class VelratoCashFlowService
     Private Shared Function BuildCore(ByVal fromDate As Date, ByVal toDate As Date,
                                       ByVal connectionString As String,
                                       ByVal allowSchemaSetup As Boolean,
-                                      Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing) As VelratoCashFlowBuildResult
+                                      Optional ByVal scope As SilaFinancialBranchReadScope = Nothing) As VelratoCashFlowBuildResult
         If fromDate.Date > toDate.Date Then
             Return VelratoCashFlowBuildResult.CreateValidation("تاريخ بداية قائمة التدفقات أكبر من تاريخ النهاية.")
         End If
@@ -652,19 +652,19 @@ Public NotInheritable Class VelratoCashFlowService
                                         ByVal ctx As CashContext)
         ' The three main sections always get a header and a subtotal, even when empty. A period
         ' with no investing cash still shows a zero subtotal.
-        For Each activity In {VelratoCashFlowActivityCode.Operating, VelratoCashFlowActivityCode.Investing, VelratoCashFlowActivityCode.Financing}
+        For Each activity In {SilaCashFlowActivityCode.Operating, SilaCashFlowActivityCode.Investing, SilaCashFlowActivityCode.Financing}
             Dim sortStart = CInt(activity) * 1000
             result.Lines.Rows.Add("Header", CInt(activity), ActivityName(CInt(activity)), SectionCaption(activity), DBNull.Value, DBNull.Value, DBNull.Value, "", 0, sortStart)
             AddActivityLines(result, accumulators, activity)
             AddSubtotal(result, accumulators, activity, sortStart + 950)
         Next
         ' Exchange effect lines appear only when present, with no header or subtotal of their own.
-        If accumulators.Values.Where(Function(item) item.ActivityCode = VelratoCashFlowActivityCode.ExchangeEffect).ToList().Count > 0 Then
-            AddActivityLines(result, accumulators, VelratoCashFlowActivityCode.ExchangeEffect)
+        If accumulators.Values.Where(Function(item) item.ActivityCode = SilaCashFlowActivityCode.ExchangeEffect).ToList().Count > 0 Then
+            AddActivityLines(result, accumulators, SilaCashFlowActivityCode.ExchangeEffect)
         End If
         ' All unclassified accumulators fold into one warning row that carries the first one's
         ' caption and key.
-        Dim unclassifiedRows = accumulators.Values.Where(Function(item) item.ActivityCode = VelratoCashFlowActivityCode.Unclassified).ToList()
+        Dim unclassifiedRows = accumulators.Values.Where(Function(item) item.ActivityCode = SilaCashFlowActivityCode.Unclassified).ToList()
         result.UnclassifiedGrossAmount = RoundMoney(unclassifiedRows.Sum(Function(item) item.CashIn + item.CashOut))
         ' Counts detail rows, so a restricted aggregate row counts once however many movements it
         ' holds.
@@ -712,7 +712,7 @@ Public NotInheritable Class VelratoCashFlowService
 
     Private Shared Sub AddActivityLines(ByVal result As VelratoCashFlowBuildResult,
                                         ByVal accumulators As Dictionary(Of String, LineAccumulator),
-                                        ByVal activity As VelratoCashFlowActivityCode)
+                                        ByVal activity As SilaCashFlowActivityCode)
         Dim rows As List(Of LineAccumulator) = accumulators.Values.
             Where(Function(item) item.ActivityCode = activity).
             OrderBy(Function(item) item.DisplayOrder).
@@ -727,7 +727,7 @@ Public NotInheritable Class VelratoCashFlowService
 
     Private Shared Sub AddSubtotal(ByVal result As VelratoCashFlowBuildResult,
                                    ByVal accumulators As Dictionary(Of String, LineAccumulator),
-                                   ByVal activity As VelratoCashFlowActivityCode,
+                                   ByVal activity As SilaCashFlowActivityCode,
                                    ByVal sortOrder As Integer)
         Dim inflow = accumulators.Values.Where(Function(item) item.ActivityCode = activity).Sum(Function(item) item.CashIn)
         Dim outflow = accumulators.Values.Where(Function(item) item.ActivityCode = activity).Sum(Function(item) item.CashOut)
@@ -735,11 +735,11 @@ Public NotInheritable Class VelratoCashFlowService
                               RoundMoney(inflow - outflow), "", 0, sortOrder)
     End Sub
 
-    Private Shared Function SectionCaption(ByVal code As VelratoCashFlowActivityCode) As String
+    Private Shared Function SectionCaption(ByVal code As SilaCashFlowActivityCode) As String
         Select Case code
-            Case VelratoCashFlowActivityCode.Operating : Return "التدفقات من الأنشطة التشغيلية"
-            Case VelratoCashFlowActivityCode.Investing : Return "التدفقات من الأنشطة الاستثمارية"
-            Case VelratoCashFlowActivityCode.Financing : Return "التدفقات من الأنشطة التمويلية"
+            Case SilaCashFlowActivityCode.Operating : Return "التدفقات من الأنشطة التشغيلية"
+            Case SilaCashFlowActivityCode.Investing : Return "التدفقات من الأنشطة الاستثمارية"
+            Case SilaCashFlowActivityCode.Financing : Return "التدفقات من الأنشطة التمويلية"
             Case Else : Return ActivityName(CInt(code))
         End Select
     End Function
@@ -782,7 +782,7 @@ Public NotInheritable Class VelratoCashFlowService
             If activity < 1 OrElse activity > 5 Then Continue For
             Dim item = New MappingInfo With {
                 .TreeID = SafeLong(row("TreeID")),
-                .ActivityCode = CType(activity, VelratoCashFlowActivityCode),
+                .ActivityCode = CType(activity, SilaCashFlowActivityCode),
                 .LineCaption = SafeText(row("LineCaption")),
                 .DisplayOrder = CInt(SafeLong(row("DisplayOrder"))),
                 .EditUser = SafeLong(row("EditUser"))
@@ -825,8 +825,8 @@ Public NotInheritable Class VelratoCashFlowService
     ''' </summary>
     Private Shared Function IsAutomaticSeed(ByVal map As MappingInfo,
                                             ByVal accounts As Dictionary(Of Long, AccountInfo)) As Boolean
-        If map.ActivityCode = VelratoCashFlowActivityCode.Investing _
-           OrElse map.ActivityCode = VelratoCashFlowActivityCode.Financing Then Return False
+        If map.ActivityCode = SilaCashFlowActivityCode.Investing _
+           OrElse map.ActivityCode = SilaCashFlowActivityCode.Financing Then Return False
         If map.EditUser <> 0 Then Return False
         Dim account As AccountInfo = Nothing
         If Not accounts.TryGetValue(map.TreeID, account) Then Return False
@@ -868,7 +868,7 @@ Public NotInheritable Class VelratoCashFlowService
             AddStaticRoot(roots, result.StaticRow, "TreeID_Khazena")
             AddStaticRoot(roots, result.StaticRow, "TreeID_Bank")
             For Each item In result.Manual.Values
-                If item.ActivityCode = VelratoCashFlowActivityCode.CashEquivalent Then roots.Add(item.TreeID)
+                If item.ActivityCode = SilaCashFlowActivityCode.CashEquivalent Then roots.Add(item.TreeID)
             Next
             If roots.Count > 0 Then
                 For Each account In result.Accounts.Values
@@ -882,9 +882,9 @@ Public NotInheritable Class VelratoCashFlowService
             For Each item In result.Manual.Values
                 Dim accountName = If(result.Accounts.ContainsKey(item.TreeID), result.Accounts(item.TreeID).TreeName, item.TreeID.ToString())
                 Dim positionCash = result.CashSet.Contains(item.TreeID)
-                If item.ActivityCode = VelratoCashFlowActivityCode.CashEquivalent AndAlso Not positionCash Then
+                If item.ActivityCode = SilaCashFlowActivityCode.CashEquivalent AndAlso Not positionCash Then
                     result.Notices.Add("إعداد التدفقات يصنف «" & accountName & "» نقدًا لكنه ليس نقدًا في قائمة المركز المالي، لذلك لم يُعتمد هذا التصنيف.")
-                ElseIf item.ActivityCode <> VelratoCashFlowActivityCode.CashEquivalent AndAlso positionCash Then
+                ElseIf item.ActivityCode <> SilaCashFlowActivityCode.CashEquivalent AndAlso positionCash Then
                     result.Notices.Add("إعداد التدفقات يصنف «" & accountName & "» ضمن " & ActivityName(CInt(item.ActivityCode)) & " لكنه نقد في قائمة المركز المالي، لذلك لم يُعتمد هذا التصنيف.")
                 End If
             Next
@@ -956,7 +956,7 @@ Public NotInheritable Class VelratoCashFlowService
         Dim visited As New HashSet(Of Long)
         Do While current <> 0 AndAlso visited.Add(current)
             Dim direct As MappingInfo = Nothing
-            If ctx.Manual.TryGetValue(current, direct) AndAlso direct.ActivityCode <> VelratoCashFlowActivityCode.CashEquivalent Then Return direct
+            If ctx.Manual.TryGetValue(current, direct) AndAlso direct.ActivityCode <> SilaCashFlowActivityCode.CashEquivalent Then Return direct
             Dim account As AccountInfo = Nothing
             If Not ctx.Accounts.TryGetValue(current, account) Then Exit Do
             current = account.TreeParentID
@@ -1078,9 +1078,9 @@ Public NotInheritable Class VelratoCashFlowService
     ''' </summary>
     Private Shared Function ClassifierCode(ByVal treeID As Long, ByVal ctx As CashContext) As String
         If ctx.ClassifierCodes Is Nothing Then
-            Dim request As New VelratoAccountClassRequest With {.ChartMode = 2}
+            Dim request As New SilaAccountClassRequest With {.ChartMode = 2}
             For Each account In ctx.Accounts.Values
-                request.Accounts.Add(New VelratoAccountClassInput With {
+                request.Accounts.Add(New SilaAccountClassInput With {
                     .TreeID = account.TreeID, .TreeParentID = account.TreeParentID,
                     .TreeNum = account.TreeNum, .TreeName = account.TreeName,
                     .TreeType = account.TreeType
@@ -1092,8 +1092,8 @@ Public NotInheritable Class VelratoCashFlowService
                         ' Only positive anchor IDs are passed; static columns that are absent are
                         ' skipped.
                         Dim anchorID = SafeLong(ctx.StaticRow(pair.Key))
-                        If anchorID > 0 Then request.Anchors.Add(New VelratoAccountClassAnchor With {
-                            .TreeID = anchorID, .Code = pair.Value, .Source = VelratoAccountClassSource.StaticRoot
+                        If anchorID > 0 Then request.Anchors.Add(New SilaAccountClassAnchor With {
+                            .TreeID = anchorID, .Code = pair.Value, .Source = SilaAccountClassSource.StaticRoot
                         })
                     End If
                 Next
@@ -1114,25 +1114,25 @@ Public NotInheritable Class VelratoCashFlowService
     ''' unclassified movements share one line key.
     ''' </summary>
     Private Shared Function Cat(ByVal key As String, ByVal stockOnly As Boolean) As LineSpec
-        Dim activity As VelratoCashFlowActivityCode
+        Dim activity As SilaCashFlowActivityCode
         Dim caption As String
         Dim sort As Integer
         Select Case key
-            Case "CUSTOMERS" : activity = VelratoCashFlowActivityCode.Operating : caption = "المقبوضات من العملاء والمبيعات" : sort = 2010
-            Case "SUPPLIERS" : activity = VelratoCashFlowActivityCode.Operating : caption = "المدفوعات للموردين والمشتريات" : sort = 2020
-            Case "EXPENSES" : activity = VelratoCashFlowActivityCode.Operating : caption = "مدفوعات المصروفات التشغيلية" : sort = 2030
-            Case "SALARIES" : activity = VelratoCashFlowActivityCode.Operating : caption = "مدفوعات الرواتب والموظفين" : sort = 2040
-            Case "OTHER_OP" : activity = VelratoCashFlowActivityCode.Operating : caption = "تدفقات تشغيلية أخرى" : sort = 2090
-            Case "INV_OUT" : activity = VelratoCashFlowActivityCode.Investing : caption = "مدفوعات لشراء أصول ثابتة وأصول طويلة الأجل" : sort = 3010
-            Case "INV_IN" : activity = VelratoCashFlowActivityCode.Investing : caption = "متحصلات من بيع أصول ثابتة وأصول طويلة الأجل" : sort = 3020
-            Case "INV_OTHER" : activity = VelratoCashFlowActivityCode.Investing : caption = "إيرادات ومصروفات استثمارية" : sort = 3030
-            Case "CAPITAL" : activity = VelratoCashFlowActivityCode.Financing : caption = "رأس المال والاحتياطيات" : sort = 4010
-            Case "PARTNERS_IN" : activity = VelratoCashFlowActivityCode.Financing : caption = "إيداعات الشركاء" : sort = 4020
-            Case "PARTNERS_OUT" : activity = VelratoCashFlowActivityCode.Financing : caption = "مسحوبات الشركاء" : sort = 4030
-            Case "LOANS" : activity = VelratoCashFlowActivityCode.Financing : caption = "القروض والالتزامات طويلة الأجل" : sort = 4040
-            Case "FIN_COST" : activity = VelratoCashFlowActivityCode.Financing : caption = "تكاليف وإيرادات التمويل" : sort = 4050
-            Case "FX" : activity = VelratoCashFlowActivityCode.ExchangeEffect : caption = "أثر تغير أسعار الصرف على النقد وما في حكمه" : sort = 5010
-            Case Else : key = "UNCLASSIFIED" : activity = VelratoCashFlowActivityCode.Unclassified : caption = "حركات نقدية غير مصنفة" : sort = 6000
+            Case "CUSTOMERS" : activity = SilaCashFlowActivityCode.Operating : caption = "المقبوضات من العملاء والمبيعات" : sort = 2010
+            Case "SUPPLIERS" : activity = SilaCashFlowActivityCode.Operating : caption = "المدفوعات للموردين والمشتريات" : sort = 2020
+            Case "EXPENSES" : activity = SilaCashFlowActivityCode.Operating : caption = "مدفوعات المصروفات التشغيلية" : sort = 2030
+            Case "SALARIES" : activity = SilaCashFlowActivityCode.Operating : caption = "مدفوعات الرواتب والموظفين" : sort = 2040
+            Case "OTHER_OP" : activity = SilaCashFlowActivityCode.Operating : caption = "تدفقات تشغيلية أخرى" : sort = 2090
+            Case "INV_OUT" : activity = SilaCashFlowActivityCode.Investing : caption = "مدفوعات لشراء أصول ثابتة وأصول طويلة الأجل" : sort = 3010
+            Case "INV_IN" : activity = SilaCashFlowActivityCode.Investing : caption = "متحصلات من بيع أصول ثابتة وأصول طويلة الأجل" : sort = 3020
+            Case "INV_OTHER" : activity = SilaCashFlowActivityCode.Investing : caption = "إيرادات ومصروفات استثمارية" : sort = 3030
+            Case "CAPITAL" : activity = SilaCashFlowActivityCode.Financing : caption = "رأس المال والاحتياطيات" : sort = 4010
+            Case "PARTNERS_IN" : activity = SilaCashFlowActivityCode.Financing : caption = "إيداعات الشركاء" : sort = 4020
+            Case "PARTNERS_OUT" : activity = SilaCashFlowActivityCode.Financing : caption = "مسحوبات الشركاء" : sort = 4030
+            Case "LOANS" : activity = SilaCashFlowActivityCode.Financing : caption = "القروض والالتزامات طويلة الأجل" : sort = 4040
+            Case "FIN_COST" : activity = SilaCashFlowActivityCode.Financing : caption = "تكاليف وإيرادات التمويل" : sort = 4050
+            Case "FX" : activity = SilaCashFlowActivityCode.ExchangeEffect : caption = "أثر تغير أسعار الصرف على النقد وما في حكمه" : sort = 5010
+            Case Else : key = "UNCLASSIFIED" : activity = SilaCashFlowActivityCode.Unclassified : caption = "حركات نقدية غير مصنفة" : sort = 6000
         End Select
         Return New LineSpec With {.Activity = activity, .Key = key, .Caption = caption, .Sort = sort, .StockOnly = stockOnly}
     End Function
@@ -1160,7 +1160,7 @@ Public NotInheritable Class VelratoCashFlowService
                                            ByVal boundaryDate As Date,
                                            ByVal inclusive As Boolean,
                                            Optional ByVal connectionString As String = Nothing,
-                                           Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing,
+                                           Optional ByVal scope As SilaFinancialBranchReadScope = Nothing,
                                            Optional ByRef legacyOpeningUnavailable As Boolean = False,
                                            Optional ByVal upperDate As Date = Nothing) As Decimal
         ' Date.MinValue means no upper limit. The closing call passes it because the inclusive
@@ -1202,7 +1202,7 @@ Public NotInheritable Class VelratoCashFlowService
     Private Shared Function GetLegacyOpeningCashBalance(ByVal cashAccountIDs As List(Of Long),
                                                         ByVal boundaryDate As Date,
                                                         ByVal connectionString As String,
-                                                        Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing,
+                                                        Optional ByVal scope As SilaFinancialBranchReadScope = Nothing,
                                                         Optional ByRef unavailable As Boolean = False) As Decimal
         If cashAccountIDs Is Nothing OrElse cashAccountIDs.Count = 0 Then Return 0D
         ' Legacy balances carry no branch. In a branch-scoped read, any nonzero amount or any
@@ -1262,7 +1262,7 @@ Public NotInheritable Class VelratoCashFlowService
     Private Shared Function GetPeriodCashChange(ByVal cashAccountIDs As List(Of Long),
                                                 ByVal fromDate As Date, ByVal toDate As Date,
                                                 Optional ByVal connectionString As String = Nothing,
-                                                Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing) As Decimal
+                                                Optional ByVal scope As SilaFinancialBranchReadScope = Nothing) As Decimal
         Dim extraParameters As List(Of SqlParameter) = Nothing
         Dim branchFilter = BuildBranchFilterText(scope, "q.BranchID", "@fsCashChange", extraParameters)
         Dim sql = "SELECT SUM(ISNULL(q.ma,0)-ISNULL(q.da,0)) AS CashChange " &
@@ -1287,7 +1287,7 @@ Public NotInheritable Class VelratoCashFlowService
     Private Shared Function LoadPeriodJournalLines(ByVal cashAccountIDs As List(Of Long),
                                                    ByVal fromDate As Date, ByVal toDate As Date,
                                                    Optional ByVal connectionString As String = Nothing,
-                                                   Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing) As DataTable
+                                                   Optional ByVal scope As SilaFinancialBranchReadScope = Nothing) As DataTable
         Dim extraCteParameters As List(Of SqlParameter) = Nothing
         Dim extraOuterParameters As List(Of SqlParameter) = Nothing
         Dim cteBranchFilter = BuildBranchFilterText(scope, "q.BranchID", "@fsCashCte", extraCteParameters)
@@ -1340,7 +1340,7 @@ Public NotInheritable Class VelratoCashFlowService
             & "AND ISNULL(" & headerAlias & ".Del,0)<>1 AND ISNULL(" & headerAlias & ".DocumentWait,0)<>1 "
     End Function
 
-    Private Shared Function BuildBranchFilterText(ByVal scope As VelratoFinancialBranchReadScope,
+    Private Shared Function BuildBranchFilterText(ByVal scope As SilaFinancialBranchReadScope,
                                                   ByVal qualifiedColumn As String,
                                                   ByVal parameterPrefix As String,
                                                   ByRef extraParameters As List(Of SqlParameter)) As String
@@ -1382,22 +1382,22 @@ Public NotInheritable Class VelratoCashFlowService
     ''' Only IsAutomaticSeed uses these values, to recognize seed rows. Changing them changes which
     ''' saved rows are ignored.
     ''' </summary>
-    Private Shared Function DefaultDisplayOrder(ByVal code As VelratoCashFlowActivityCode) As Integer
+    Private Shared Function DefaultDisplayOrder(ByVal code As SilaCashFlowActivityCode) As Integer
         Select Case code
-            Case VelratoCashFlowActivityCode.Operating : Return 1000
-            Case VelratoCashFlowActivityCode.Investing : Return 2000
-            Case VelratoCashFlowActivityCode.Financing : Return 3000
-            Case VelratoCashFlowActivityCode.ExchangeEffect : Return 4000
+            Case SilaCashFlowActivityCode.Operating : Return 1000
+            Case SilaCashFlowActivityCode.Investing : Return 2000
+            Case SilaCashFlowActivityCode.Financing : Return 3000
+            Case SilaCashFlowActivityCode.ExchangeEffect : Return 4000
             Case Else : Return 0
         End Select
     End Function
 
-    Private Shared Function SubtotalCaption(ByVal code As VelratoCashFlowActivityCode) As String
+    Private Shared Function SubtotalCaption(ByVal code As SilaCashFlowActivityCode) As String
         Select Case code
-            Case VelratoCashFlowActivityCode.Operating : Return "صافي التدفقات النقدية من الأنشطة التشغيلية"
-            Case VelratoCashFlowActivityCode.Investing : Return "صافي التدفقات النقدية من الأنشطة الاستثمارية"
-            Case VelratoCashFlowActivityCode.Financing : Return "صافي التدفقات النقدية من الأنشطة التمويلية"
-            Case VelratoCashFlowActivityCode.ExchangeEffect : Return "أثر تغير أسعار الصرف على النقد وما في حكمه"
+            Case SilaCashFlowActivityCode.Operating : Return "صافي التدفقات النقدية من الأنشطة التشغيلية"
+            Case SilaCashFlowActivityCode.Investing : Return "صافي التدفقات النقدية من الأنشطة الاستثمارية"
+            Case SilaCashFlowActivityCode.Financing : Return "صافي التدفقات النقدية من الأنشطة التمويلية"
+            Case SilaCashFlowActivityCode.ExchangeEffect : Return "أثر تغير أسعار الصرف على النقد وما في حكمه"
             Case Else : Return "صافي التدفقات"
         End Select
     End Function

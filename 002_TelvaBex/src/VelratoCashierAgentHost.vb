@@ -30,7 +30,7 @@ Partial Friend NotInheritable Class VelratoCashierAgentHost
     Private Shared _tray As NotifyIcon
     Private Shared _stopEvent As Threading.EventWaitHandle
     Private Shared _uiTimer As Timer
-    Private Shared _statusForm As VelratoCashierAgentStatusForm
+    Private Shared _statusForm As SilaCashierAgentStatusForm
     Private Shared _startedUtc As DateTime
 
     Private Shared _pairing As AgentPairing
@@ -349,7 +349,7 @@ Partial Friend NotInheritable Class VelratoCashierAgentHost
         Try
             ' A closed form is disposed, so a new one is created on the next click.
             If _statusForm Is Nothing OrElse _statusForm.IsDisposed Then
-                _statusForm = New VelratoCashierAgentStatusForm()
+                _statusForm = New SilaCashierAgentStatusForm()
             End If
             _statusForm.Show()
             _statusForm.Activate()

@@ -89,9 +89,9 @@ Public NotInheritable Class VelratoClientDiagnosticsReporter
         End Try
     End Sub
 
-    Friend Shared Function BuildPayload(record As VelratoFailureRecord, stage As String, screenName As String) As VelratoClientDiagnosticsPayload
+    Friend Shared Function BuildPayload(record As SilaFailureRecord, stage As String, screenName As String) As SilaClientDiagnosticsPayload
         Dim text = If(record Is Nothing, String.Empty, record.Text)
-        Dim payload As New VelratoClientDiagnosticsPayload With {
+        Dim payload As New SilaClientDiagnosticsPayload With {
             .Kind = If((If(stage, String.Empty)).StartsWith("Unhandled.", StringComparison.Ordinal), "Crash", "Error"),
             .Stage = Cap(FirstValue(text, "Stage"), 64),
             .ScreenName = Cap(screenName, 120)
@@ -138,7 +138,7 @@ Public NotInheritable Class VelratoClientDiagnosticsReporter
         Return payload
     End Function
 
-    Friend Shared Function SerializePayload(payload As VelratoClientDiagnosticsPayload) As String
+    Friend Shared Function SerializePayload(payload As SilaClientDiagnosticsPayload) As String
         Dim text As New StringBuilder
         ' The file name uses the "N" form, but the content uses "D". DeserializePayload accepts
         ' both.
@@ -156,10 +156,10 @@ Public NotInheritable Class VelratoClientDiagnosticsReporter
         Return text.ToString()
     End Function
 
-    Friend Shared Function DeserializePayload(text As String) As VelratoClientDiagnosticsPayload
+    Friend Shared Function DeserializePayload(text As String) As SilaClientDiagnosticsPayload
         Try
             If String.IsNullOrEmpty(text) Then Return Nothing
-            Dim payload As New VelratoClientDiagnosticsPayload
+            Dim payload As New SilaClientDiagnosticsPayload
             Dim values As New Dictionary(Of String, String)(StringComparer.Ordinal)
             For Each line In text.Split(ControlChars.Lf)
                 Dim entry = line.TrimEnd(ControlChars.Cr)
@@ -197,8 +197,8 @@ Public NotInheritable Class VelratoClientDiagnosticsReporter
         End Try
     End Function
 
-    Friend Shared Function CollectInventory() As VelratoClientDeviceInventory
-        Dim inventory As New VelratoClientDeviceInventory()
+    Friend Shared Function CollectInventory() As SilaClientDeviceInventory
+        Dim inventory As New SilaClientDeviceInventory()
 
         Try
             ' Each probe has its own Try, so one failing probe only leaves its own fields unset.
@@ -274,11 +274,11 @@ Public NotInheritable Class VelratoClientDiagnosticsReporter
         Return inventory
     End Function
 
-    Private Shared Sub OnCaptured(record As VelratoFailureRecord, stage As String)
+    Private Shared Sub OnCaptured(record As SilaFailureRecord, stage As String)
         If EnqueueRecord(record, stage, SafeActiveScreenName()) Then QueueSend()
     End Sub
 
-    Private Shared Function EnqueueRecord(record As VelratoFailureRecord, stage As String, screen As String) As Boolean
+    Private Shared Function EnqueueRecord(record As SilaFailureRecord, stage As String, screen As String) As Boolean
         Try
             If _identity Is Nothing OrElse record Is Nothing OrElse String.IsNullOrWhiteSpace(record.Reference) Then Return False
             Dim payload = BuildPayload(record, stage, screen)
@@ -323,7 +323,7 @@ Public NotInheritable Class VelratoClientDiagnosticsReporter
                     If stage Is Nothing OrElse Not Regex.IsMatch(stage, "\A[A-Za-z0-9_.]{1,64}\z") Then Continue For
                     ' The stamp is written only after the report was queued, and only successful
                     ' imports count toward the limit of MaxOutboxFiles.
-                    If EnqueueRecord(New VelratoFailureRecord With {.Reference = reference.ToString("N"), .Text = text}, stage, String.Empty) Then
+                    If EnqueueRecord(New SilaFailureRecord With {.Reference = reference.ToString("N"), .Text = text}, stage, String.Empty) Then
                         File.WriteAllText(stampPath, Date.UtcNow.ToString("O", CultureInfo.InvariantCulture), New UTF8Encoding(False))
                         imported += 1
                     End If
@@ -416,7 +416,7 @@ Public NotInheritable Class VelratoClientDiagnosticsReporter
         End Try
     End Sub
 
-    Private Shared Function TrySendReport(payload As VelratoClientDiagnosticsPayload, ByRef resultCode As String) As Boolean
+    Private Shared Function TrySendReport(payload As SilaClientDiagnosticsPayload, ByRef resultCode As String) As Boolean
         Try
             resultCode = ZaldaTorSqlTransport.ReportDiagnostic(_connectionString, _identity, payload)
             Return True

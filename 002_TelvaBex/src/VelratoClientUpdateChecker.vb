@@ -33,14 +33,14 @@ Public NotInheritable Class VelratoClientUpdateChecker
     ''' فحص يدوي من «فحص وتحديث» عبر «مدير خدمات سيلا».
     ''' يمرّر الرخصة والنسخة من الكلاينت المحلي فقط.
     ''' </summary>
-    Public Shared Function CheckNow() As VelratoClientUpdateOffer
+    Public Shared Function CheckNow() As SilaClientUpdateOffer
         Try
             ' المنتجات غير سيلا لا تُفحص.
             If Not VelratoUpdateProductPolicy.IsVelratoProduct() Then Return Nothing
 
             ' شرطان للفحص اليدوي: الحزمة الميدوية نشطة (رخصة سحابية) + نوع الاشتراك خدمي (SS / اشتراك).
             If Not IsEligibleSubscriptionLicense() Then
-                Return New VelratoClientUpdateOffer With {.ResultCode = "NOT_ELIGIBLE"}
+                Return New SilaClientUpdateOffer With {.ResultCode = "NOT_ELIGIBLE"}
             End If
 
             ' Nothing, not NOT_ELIGIBLE, comes back when the support profile is unconfigured or
@@ -78,7 +78,7 @@ Public NotInheritable Class VelratoClientUpdateChecker
     ''' ودون قاعدة النظام. مسار تجريبي مؤقت لفريق سيلا: يجلب التارأة من <see cref="PublicManifestUrl"/>
     ''' ويقارن رقم إصدارها بنسخة التطبيق الحالية ليظهر العرض فوراً عبر نفس مسار الإظهار.
     ''' </summary>
-    Public Shared Function CheckPublicChannel() As VelratoClientUpdateOffer
+    Public Shared Function CheckPublicChannel() As SilaClientUpdateOffer
         Try
             Dim payload As Byte() = Nothing
             If Not VelratoClientUpdateChannel.TryDownloadBytes(PublicManifestUrl, 8388608L, payload) Then Return Nothing
@@ -94,10 +94,10 @@ Public NotInheritable Class VelratoClientUpdateChecker
 
             ' An equal or older remote version yields UP_TO_DATE, carrying the remote version.
             If remoteVersion.CompareTo(currentVersion) <= 0 Then
-                Return New VelratoClientUpdateOffer With {.ResultCode = "UP_TO_DATE", .Version = manifest.Version}
+                Return New SilaClientUpdateOffer With {.ResultCode = "UP_TO_DATE", .Version = manifest.Version}
             End If
 
-            Return New VelratoClientUpdateOffer With {
+            Return New SilaClientUpdateOffer With {
                 .ResultCode = "OK",
                 .Version = manifest.Version,
                 .ManifestUrl = PublicManifestUrl,
@@ -214,7 +214,7 @@ Public NotInheritable Class VelratoClientUpdateChecker
     End Sub
 
 
-    Friend Shared Sub ShowOffer(offer As VelratoClientUpdateOffer, allowSnooze As Boolean)
+    Friend Shared Sub ShowOffer(offer As SilaClientUpdateOffer, allowSnooze As Boolean)
         Dim main As Form = Nothing
         Try
             ' This can run on the worker thread; any enumeration error just means no dialog is

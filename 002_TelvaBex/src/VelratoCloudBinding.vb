@@ -97,7 +97,7 @@ End Class
 
 ''' <summary>حالة الربط السحابي.</summary>
 Public Class VelratoCloudBinding
-    Public Property Mode As VelratoConnectionMode = VelratoConnectionMode.Online
+    Public Property Mode As SilaConnectionMode = SilaConnectionMode.Online
     Public Property ServiceUrl As String
     Public Property DeviceToken As String
     Public Property LastDatabase As String
@@ -123,7 +123,7 @@ Public Class VelratoCloudBinding
     ''' <summary>
     ''' New instances start with empty collections rather than Nothing.
     ''' </summary>
-    Public Property SavedAccounts As New List(Of VelratoCloudSavedAccount)()
+    Public Property SavedAccounts As New List(Of SilaCloudSavedAccount)()
     Public Property AccountEnrollmentHash As String
     Public Property AccountEnrollmentNonce As String
     Public Property AccountEnrollmentNonces As New Dictionary(Of String, String)()

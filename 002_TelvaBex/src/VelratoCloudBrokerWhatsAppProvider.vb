@@ -5,14 +5,14 @@ Imports System.Threading
 Imports Newtonsoft.Json.Linq
 
 Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
-    Implements IVelratoWhatsAppProvider
-    Implements IVelratoWhatsAppExtendedMediaProvider
-    Implements IVelratoWhatsAppPhoneVerificationProvider
-    Implements IVelratoWhatsAppSessionAdministrationProvider
-    Implements IVelratoWhatsAppRoutingCredentialProvider
-    Implements IVelratoWhatsAppSessionAdoptionProvider
-    Implements IVelratoWhatsAppCloudBrokerProvider
-    Implements IVelratoWhatsAppSessionCredentialObserver
+    Implements ISilaWhatsAppProvider
+    Implements ISilaWhatsAppExtendedMediaProvider
+    Implements ISilaWhatsAppPhoneVerificationProvider
+    Implements ISilaWhatsAppSessionAdministrationProvider
+    Implements ISilaWhatsAppRoutingCredentialProvider
+    Implements ISilaWhatsAppSessionAdoptionProvider
+    Implements ISilaWhatsAppCloudBrokerProvider
+    Implements ISilaWhatsAppSessionCredentialObserver
 
     ''' <summary>
     ''' Every broker route is prefixed with this, for example
@@ -24,14 +24,14 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
     ''' is emptied (see NoteSession).
     ''' </summary>
     Private Const MaximumRememberedKeys As Integer = 512
-    Private ReadOnly _transport As IVelratoCloudBrokerTransport
-    Private ReadOnly _direct As VelratoWasenderWhatsAppProvider
+    Private ReadOnly _transport As ISilaCloudBrokerTransport
+    Private ReadOnly _direct As SilaWasenderWhatsAppProvider
     Private ReadOnly _phoneLookup As Func(Of String, String)
     Private ReadOnly _clock As Func(Of DateTime)
     'THIS LINE WAS MODIFIED FOR THE WHATSAPP LINKING OPTIMISATION PATCH: block a known refusing session before network call, and keep refusal/connect backoff memory.
-    Private ReadOnly _cooldownStore As IVelratoCloudBrokerCooldownStore
+    Private ReadOnly _cooldownStore As ISilaCloudBrokerCooldownStore
     'THIS LINE WAS MODIFIED FOR THE WHATSAPP LINKING RESTRUCTURE PATCH: durable routing-credential sink.
-    Private ReadOnly _credentialSink As IVelratoWhatsAppSessionCredentialSink
+    Private ReadOnly _credentialSink As ISilaWhatsAppSessionCredentialSink
     ''' <summary>
     ''' This guards _keys, _sessionByKey and _cooldowns. Cooldowns() must be called only while
     ''' this lock is held.
@@ -40,7 +40,7 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
     Private ReadOnly _keys As New Dictionary(Of String, KeyMemo)(StringComparer.Ordinal)
     Private ReadOnly _sessionByKey As New Dictionary(Of String, String)(StringComparer.Ordinal)
     'THIS LINE WAS MODIFIED FOR THE WHATSAPP LINKING OPTIMISATION PATCH: loaded lazily from the durable store after every restart.
-    Private _cooldowns As Dictionary(Of String, VelratoCloudBrokerCooldown)
+    Private _cooldowns As Dictionary(Of String, SilaCloudBrokerCooldown)
     ''' <summary>
     ''' A remembered key is served without any network call for this long, then dropped lazily
     ''' on the next lookup.
@@ -59,33 +59,33 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
     ''' _direct using the session key. A Nothing transport is allowed and makes every broker
     ''' call fail with WA_BROKER_NOT_AVAILABLE.
     ''' </summary>
-    Friend Sub New(transport As IVelratoCloudBrokerTransport,
+    Friend Sub New(transport As ISilaCloudBrokerTransport,
                    httpClient As HttpClient,
                    phoneLookup As Func(Of String, String),
                    Optional sessionBaseUri As Uri = Nothing,
                    Optional clock As Func(Of DateTime) = Nothing,
-                   Optional cooldownStore As IVelratoCloudBrokerCooldownStore = Nothing,
-                   Optional credentialSink As IVelratoWhatsAppSessionCredentialSink = Nothing)
+                   Optional cooldownStore As ISilaCloudBrokerCooldownStore = Nothing,
+                   Optional credentialSink As ISilaWhatsAppSessionCredentialSink = Nothing)
         If httpClient Is Nothing Then
             Throw New ArgumentNullException(NameOf(httpClient))
         End If
         ' All expiry times are computed and compared using this clock. The default is UTC.
         If clock Is Nothing Then clock = Function() DateTime.UtcNow
         _transport = transport
-        _direct = New VelratoWasenderWhatsAppProvider(httpClient, New VelratoWhatsAppNoAccountTokenSource(), sessionBaseUri)
+        _direct = New SilaWasenderWhatsAppProvider(httpClient, New VelratoWhatsAppNoAccountTokenSource(), sessionBaseUri)
         _phoneLookup = phoneLookup
         _clock = clock
         _cooldownStore = cooldownStore
         _credentialSink = credentialSink
     End Sub
 
-    Public ReadOnly Property AdministrationAvailable As Boolean Implements IVelratoWhatsAppCloudBrokerProvider.AdministrationAvailable
+    Public ReadOnly Property AdministrationAvailable As Boolean Implements ISilaWhatsAppCloudBrokerProvider.AdministrationAvailable
         Get
             Return _transport IsNot Nothing
         End Get
     End Property
 
-    Public Function TryCreateRoutingCredential(sessionId As String) As String Implements IVelratoWhatsAppRoutingCredentialProvider.TryCreateRoutingCredential
+    Public Function TryCreateRoutingCredential(sessionId As String) As String Implements ISilaWhatsAppRoutingCredentialProvider.TryCreateRoutingCredential
         Dim id As Integer
         If Not TryParseSessionId(sessionId, id) Then
             Return Nothing
@@ -134,7 +134,7 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
     ''' A key is accepted only if it is non-blank and, once trimmed, does not start with "mvws"
     ''' in any letter case.
     ''' </summary>
-    Public Function AcceptsCredential(key As String) As Boolean Implements IVelratoWhatsAppRoutingCredentialProvider.AcceptsCredential
+    Public Function AcceptsCredential(key As String) As Boolean Implements ISilaWhatsAppRoutingCredentialProvider.AcceptsCredential
         'THIS LINE WAS MODIFIED FOR THE WHATSAPP LINKING OPTIMISATION PATCH: a "mvws" value is a child-owned legacy broker session token, never a session key.
         Return Not String.IsNullOrWhiteSpace(key) AndAlso Not key.Trim().StartsWith("mvws", StringComparison.OrdinalIgnoreCase)
     End Function
@@ -143,7 +143,7 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
     ''' This records only the key-to-session link, so that a later rejection of this key can
     ''' trigger a refresh. It neither sets a memo nor clears a cooldown.
     ''' </summary>
-    Public Sub CredentialLoaded(sessionId As String, key As String) Implements IVelratoWhatsAppSessionCredentialObserver.CredentialLoaded
+    Public Sub CredentialLoaded(sessionId As String, key As String) Implements ISilaWhatsAppSessionCredentialObserver.CredentialLoaded
         Dim id As Integer
         If Not TryParseSessionId(sessionId, id) OrElse Not AcceptsCredential(key) Then
             Return
@@ -172,55 +172,55 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
         End Select
     End Function
 
-    Public Function GetSessionStatusAsync(sessionApiKey As String, cancellationToken As Threading.CancellationToken) As Task(Of VelratoWhatsAppSessionStatusResult) Implements IVelratoWhatsAppProvider.GetSessionStatusAsync
+    Public Function GetSessionStatusAsync(sessionApiKey As String, cancellationToken As Threading.CancellationToken) As Task(Of SilaWhatsAppSessionStatusResult) Implements ISilaWhatsAppProvider.GetSessionStatusAsync
         Return WithSessionKeyAsync(sessionApiKey,
             Function(key) _direct.GetSessionStatusAsync(key, cancellationToken),
             Function(result) False)
     End Function
 
-    Public Function UploadMediaAsync(sessionApiKey As String, request As VelratoWhatsAppMediaUploadRequest, cancellationToken As Threading.CancellationToken) As Task(Of VelratoWhatsAppMediaUploadResult) Implements IVelratoWhatsAppProvider.UploadMediaAsync
+    Public Function UploadMediaAsync(sessionApiKey As String, request As SilaWhatsAppMediaUploadRequest, cancellationToken As Threading.CancellationToken) As Task(Of SilaWhatsAppMediaUploadResult) Implements ISilaWhatsAppProvider.UploadMediaAsync
         Return WithSessionKeyAsync(sessionApiKey,
             Function(key) _direct.UploadMediaAsync(key, request, cancellationToken),
             Function(result) result IsNot Nothing AndAlso Not result.Success AndAlso IsRejectedCode(result.DiagnosticCode))
     End Function
 
-    Public Function SendTextAsync(sessionApiKey As String, request As VelratoWhatsAppSendRequest, cancellationToken As Threading.CancellationToken) As Task(Of VelratoWhatsAppSendResult) Implements IVelratoWhatsAppProvider.SendTextAsync
+    Public Function SendTextAsync(sessionApiKey As String, request As SilaWhatsAppSendRequest, cancellationToken As Threading.CancellationToken) As Task(Of SilaWhatsAppSendResult) Implements ISilaWhatsAppProvider.SendTextAsync
         Return WithSessionKeyAsync(sessionApiKey, Function(key) _direct.SendTextAsync(key, request, cancellationToken), AddressOf IsRejectedSend)
     End Function
 
-    Public Function SendImageAsync(sessionApiKey As String, request As VelratoWhatsAppSendRequest, cancellationToken As Threading.CancellationToken) As Task(Of VelratoWhatsAppSendResult) Implements IVelratoWhatsAppProvider.SendImageAsync
+    Public Function SendImageAsync(sessionApiKey As String, request As SilaWhatsAppSendRequest, cancellationToken As Threading.CancellationToken) As Task(Of SilaWhatsAppSendResult) Implements ISilaWhatsAppProvider.SendImageAsync
         Return WithSessionKeyAsync(sessionApiKey, Function(key) _direct.SendImageAsync(key, request, cancellationToken), AddressOf IsRejectedSend)
     End Function
 
-    Public Function SendDocumentAsync(sessionApiKey As String, request As VelratoWhatsAppSendRequest, cancellationToken As Threading.CancellationToken) As Task(Of VelratoWhatsAppSendResult) Implements IVelratoWhatsAppProvider.SendDocumentAsync
+    Public Function SendDocumentAsync(sessionApiKey As String, request As SilaWhatsAppSendRequest, cancellationToken As Threading.CancellationToken) As Task(Of SilaWhatsAppSendResult) Implements ISilaWhatsAppProvider.SendDocumentAsync
         Return WithSessionKeyAsync(sessionApiKey, Function(key) _direct.SendDocumentAsync(key, request, cancellationToken), AddressOf IsRejectedSend)
     End Function
 
-    Public Function SendVideoAsync(sessionApiKey As String, request As VelratoWhatsAppSendRequest, cancellationToken As Threading.CancellationToken) As Task(Of VelratoWhatsAppSendResult) Implements IVelratoWhatsAppExtendedMediaProvider.SendVideoAsync
+    Public Function SendVideoAsync(sessionApiKey As String, request As SilaWhatsAppSendRequest, cancellationToken As Threading.CancellationToken) As Task(Of SilaWhatsAppSendResult) Implements ISilaWhatsAppExtendedMediaProvider.SendVideoAsync
         Return WithSessionKeyAsync(sessionApiKey, Function(key) _direct.SendVideoAsync(key, request, cancellationToken), AddressOf IsRejectedSend)
     End Function
 
-    Public Function SendAudioAsync(sessionApiKey As String, request As VelratoWhatsAppSendRequest, cancellationToken As Threading.CancellationToken) As Task(Of VelratoWhatsAppSendResult) Implements IVelratoWhatsAppExtendedMediaProvider.SendAudioAsync
+    Public Function SendAudioAsync(sessionApiKey As String, request As SilaWhatsAppSendRequest, cancellationToken As Threading.CancellationToken) As Task(Of SilaWhatsAppSendResult) Implements ISilaWhatsAppExtendedMediaProvider.SendAudioAsync
         Return WithSessionKeyAsync(sessionApiKey, Function(key) _direct.SendAudioAsync(key, request, cancellationToken), AddressOf IsRejectedSend)
     End Function
 
-    Public Function SendStickerAsync(sessionApiKey As String, request As VelratoWhatsAppSendRequest, cancellationToken As Threading.CancellationToken) As Task(Of VelratoWhatsAppSendResult) Implements IVelratoWhatsAppExtendedMediaProvider.SendStickerAsync
+    Public Function SendStickerAsync(sessionApiKey As String, request As SilaWhatsAppSendRequest, cancellationToken As Threading.CancellationToken) As Task(Of SilaWhatsAppSendResult) Implements ISilaWhatsAppExtendedMediaProvider.SendStickerAsync
         Return WithSessionKeyAsync(sessionApiKey, Function(key) _direct.SendStickerAsync(key, request, cancellationToken), AddressOf IsRejectedSend)
     End Function
 
-    Public Function IsOnWhatsAppAsync(sessionApiKey As String, recipientE164 As String, cancellationToken As Threading.CancellationToken) As Task(Of VelratoWhatsAppPhoneVerificationResult) Implements IVelratoWhatsAppPhoneVerificationProvider.IsOnWhatsAppAsync
+    Public Function IsOnWhatsAppAsync(sessionApiKey As String, recipientE164 As String, cancellationToken As Threading.CancellationToken) As Task(Of SilaWhatsAppPhoneVerificationResult) Implements ISilaWhatsAppPhoneVerificationProvider.IsOnWhatsAppAsync
         Return WithSessionKeyAsync(sessionApiKey,
             Function(key) _direct.IsOnWhatsAppAsync(key, recipientE164, cancellationToken),
             Function(result) False)
     End Function
 
-    Public Function GetSessionUserInfoAsync(sessionApiKey As String, cancellationToken As Threading.CancellationToken) As Task(Of VelratoWhatsAppSessionUserInfo) Implements IVelratoWhatsAppSessionAdministrationProvider.GetSessionUserInfoAsync
+    Public Function GetSessionUserInfoAsync(sessionApiKey As String, cancellationToken As Threading.CancellationToken) As Task(Of SilaWhatsAppSessionUserInfo) Implements ISilaWhatsAppSessionAdministrationProvider.GetSessionUserInfoAsync
         Return WithSessionKeyAsync(sessionApiKey,
             Function(key) _direct.GetSessionUserInfoAsync(key, cancellationToken),
             Function(result) False)
     End Function
 
-    Private Shared Function IsRejectedSend(result As VelratoWhatsAppSendResult) As Boolean
+    Private Shared Function IsRejectedSend(result As SilaWhatsAppSendResult) As Boolean
         Return result IsNot Nothing AndAlso result.Failed AndAlso IsRejectedCode(result.DiagnosticCode)
     End Function
 
@@ -353,17 +353,17 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
     ''' The cooldown map is loaded from the store on first use. If there is no store, or Load
     ''' returns Nothing, it starts empty with ordinal keys.
     ''' </summary>
-    Private Function Cooldowns() As Dictionary(Of String, VelratoCloudBrokerCooldown)
+    Private Function Cooldowns() As Dictionary(Of String, SilaCloudBrokerCooldown)
         If _cooldowns Is Nothing Then
             _cooldowns = If(_cooldownStore Is Nothing, Nothing, _cooldownStore.Load())
-            If _cooldowns Is Nothing Then _cooldowns = New Dictionary(Of String, VelratoCloudBrokerCooldown)(StringComparer.Ordinal)
+            If _cooldowns Is Nothing Then _cooldowns = New Dictionary(Of String, SilaCloudBrokerCooldown)(StringComparer.Ordinal)
         End If
         Return _cooldowns
     End Function
 
     Private Function ActiveCooldown(sessionId As String) As VelratoWhatsAppProviderException
         SyncLock _sync
-            Dim cooldown As VelratoCloudBrokerCooldown = Nothing
+            Dim cooldown As SilaCloudBrokerCooldown = Nothing
             ' An expired entry returns Nothing but stays in the map, so a later failure still
             ' escalates from its attempt count. Only Remember, through ClearCooldown, removes
             ' an entry.
@@ -378,7 +378,7 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
     Private Sub RecordHealFailure(sessionId As String, failure As VelratoWhatsAppProviderException)
         SyncLock _sync
             Dim data = Cooldowns()
-            Dim cooldown As VelratoCloudBrokerCooldown = Nothing
+            Dim cooldown As SilaCloudBrokerCooldown = Nothing
             data.TryGetValue(sessionId, cooldown)
             Dim refusal = IsRefusal(failure.DiagnosticCode)
             ' The attempt count carries over only while the kind of failure (refusal or not)
@@ -390,7 +390,7 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
             ' in a row pause for 1, 2 and then 5 minutes, and a fifth or later pauses for 10.
             ' Switching between a refusal and a non-refusal restarts the count at 1.
             Dim pause = If(refusal, RefusalCooldown, TransientSteps(Math.Min(attempts, TransientSteps.Length) - 1))
-            data(sessionId) = New VelratoCloudBrokerCooldown With {
+            data(sessionId) = New SilaCloudBrokerCooldown With {
                 .Code = failure.DiagnosticCode,
                 .Http = If(failure.HttpStatusCode.HasValue, failure.HttpStatusCode.Value, 0),
                 .UntilUtc = _clock().Add(pause),
@@ -409,7 +409,7 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
         End SyncLock
     End Sub
 
-    Public Async Function CreateSessionAsync(request As VelratoWhatsAppSessionCreateRequest, cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionDetails) Implements IVelratoWhatsAppProvider.CreateSessionAsync
+    Public Async Function CreateSessionAsync(request As VelratoWhatsAppSessionCreateRequest, cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionDetails) Implements ISilaWhatsAppProvider.CreateSessionAsync
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
         If String.IsNullOrWhiteSpace(request.Name) Then Throw New ArgumentException("Session name is required.", NameOf(request))
         Dim normalizedPhone = VelratoWhatsAppE164.Normalize(request.PhoneNumber)
@@ -426,26 +426,26 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
         Return session
     End Function
 
-    Public Async Function ConnectSessionAsync(sessionId As String, cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionConnectResult) Implements IVelratoWhatsAppProvider.ConnectSessionAsync
+    Public Async Function ConnectSessionAsync(sessionId As String, cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionConnectResult) Implements ISilaWhatsAppProvider.ConnectSessionAsync
         Dim data = Await CallAsync(HttpMethod.Post, SessionRoute(sessionId) & "/connect", New JObject(), cancellationToken).ConfigureAwait(False)
         Dim qr = GetString(data, "qrCode")
-        Return New VelratoWhatsAppSessionConnectResult With {
-            .Status = VelratoWasenderWhatsAppProvider.NormalizeStatus(GetString(data, "status")),
+        Return New SilaWhatsAppSessionConnectResult With {
+            .Status = SilaWasenderWhatsAppProvider.NormalizeStatus(GetString(data, "status")),
             .QrPayload = If(String.IsNullOrWhiteSpace(qr), Nothing, qr.Trim())
         }
     End Function
 
-    Public Async Function GetQrCodeAsync(sessionId As String, cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppQrCodeResult) Implements IVelratoWhatsAppProvider.GetQrCodeAsync
+    Public Async Function GetQrCodeAsync(sessionId As String, cancellationToken As CancellationToken) As Task(Of SilaWhatsAppQrCodeResult) Implements ISilaWhatsAppProvider.GetQrCodeAsync
         Dim data = Await CallAsync(HttpMethod.Get, SessionRoute(sessionId) & "/qrcode", Nothing, cancellationToken).ConfigureAwait(False)
-        Return New VelratoWhatsAppQrCodeResult With {.QrPayload = GetRequiredString(data, "qrCode").Trim()}
+        Return New SilaWhatsAppQrCodeResult With {.QrPayload = GetRequiredString(data, "qrCode").Trim()}
     End Function
 
-    Public Async Function DisconnectSessionAsync(sessionId As String, cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionStatusResult) Implements IVelratoWhatsAppProvider.DisconnectSessionAsync
+    Public Async Function DisconnectSessionAsync(sessionId As String, cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionStatusResult) Implements ISilaWhatsAppProvider.DisconnectSessionAsync
         Dim data = Await CallAsync(HttpMethod.Post, SessionRoute(sessionId) & "/disconnect", New JObject(), cancellationToken).ConfigureAwait(False)
-        Return New VelratoWhatsAppSessionStatusResult With {.Status = VelratoWasenderWhatsAppProvider.NormalizeStatus(GetString(data, "status"))}
+        Return New SilaWhatsAppSessionStatusResult With {.Status = SilaWasenderWhatsAppProvider.NormalizeStatus(GetString(data, "status"))}
     End Function
 
-    Public Async Function DeleteSessionAsync(sessionId As String, cancellationToken As CancellationToken) As Task Implements IVelratoWhatsAppProvider.DeleteSessionAsync
+    Public Async Function DeleteSessionAsync(sessionId As String, cancellationToken As CancellationToken) As Task Implements ISilaWhatsAppProvider.DeleteSessionAsync
         Dim route = SessionRoute(sessionId)
         Try
             Await CallAsync(HttpMethod.Delete, route, Nothing, cancellationToken).ConfigureAwait(False)
@@ -455,7 +455,7 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
         End Try
     End Function
 
-    Public Async Function UpdateSessionAsync(sessionId As String, request As VelratoWhatsAppSessionUpdateRequest, cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionDetails) Implements IVelratoWhatsAppSessionAdministrationProvider.UpdateSessionAsync
+    Public Async Function UpdateSessionAsync(sessionId As String, request As SilaWhatsAppSessionUpdateRequest, cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionDetails) Implements ISilaWhatsAppSessionAdministrationProvider.UpdateSessionAsync
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
         Dim payload = CreateUpdatePayload(request)
         Dim data = Await CallAsync(HttpMethod.Put, SessionRoute(sessionId), payload, cancellationToken).ConfigureAwait(False)
@@ -466,11 +466,11 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
         Return session
     End Function
 
-    Public Async Function RestartSessionAsync(sessionId As String, cancellationToken As CancellationToken) As Task Implements IVelratoWhatsAppSessionAdministrationProvider.RestartSessionAsync
+    Public Async Function RestartSessionAsync(sessionId As String, cancellationToken As CancellationToken) As Task Implements ISilaWhatsAppSessionAdministrationProvider.RestartSessionAsync
         Await CallAsync(HttpMethod.Post, SessionRoute(sessionId) & "/restart", New JObject(), cancellationToken).ConfigureAwait(False)
     End Function
 
-    Public Async Function GetSessionLogsAsync(sessionId As String, page As Integer, perPage As Integer, cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionLogPage) Implements IVelratoWhatsAppSessionAdministrationProvider.GetSessionLogsAsync
+    Public Async Function GetSessionLogsAsync(sessionId As String, page As Integer, perPage As Integer, cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionLogPage) Implements ISilaWhatsAppSessionAdministrationProvider.GetSessionLogsAsync
         If page < 1 Then Throw New ArgumentException("Page must be at least one.", NameOf(page))
         If perPage < 1 OrElse perPage > 100 Then Throw New ArgumentException("Per-page must be between one and one hundred.", NameOf(perPage))
         Dim route = SessionRoute(sessionId) & "/logs?page=" & page.ToString(CultureInfo.InvariantCulture) & "&perPage=" & perPage.ToString(CultureInfo.InvariantCulture)
@@ -478,7 +478,7 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
         Return ReadLogPage(data)
     End Function
 
-    Public Async Function RegenerateSessionApiKeyAsync(sessionId As String, cancellationToken As CancellationToken) As Task(Of String) Implements IVelratoWhatsAppSessionAdministrationProvider.RegenerateSessionApiKeyAsync
+    Public Async Function RegenerateSessionApiKeyAsync(sessionId As String, cancellationToken As CancellationToken) As Task(Of String) Implements ISilaWhatsAppSessionAdministrationProvider.RegenerateSessionApiKeyAsync
         Dim data = Await CallAsync(HttpMethod.Post, SessionRoute(sessionId) & "/regenerate-key", New JObject(), cancellationToken).ConfigureAwait(False)
         Dim key = GetRequiredString(data, "apiKey").Trim()
         If Not AcceptsCredential(key) Then
@@ -498,13 +498,13 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
         End If
         Return New VelratoWhatsAppSessionDetails With {
             .SessionId = GetRequiredIdentifier(data, "sessionId"),
-            .Status = VelratoWasenderWhatsAppProvider.NormalizeStatus(GetString(data, "status")),
+            .Status = SilaWasenderWhatsAppProvider.NormalizeStatus(GetString(data, "status")),
             .PhoneNumber = SafePhone(GetString(data, "phoneNumber")),
             .ApiKey = If(String.IsNullOrWhiteSpace(key), Nothing, key.Trim())
         }
     End Function
 
-    Private Shared Function ReadLogPage(data As JObject) As VelratoWhatsAppSessionLogPage
+    Private Shared Function ReadLogPage(data As JObject) As SilaWhatsAppSessionLogPage
         Dim items = TryCast(data("items"), JArray)
         If items Is Nothing Then Throw ResponseInvalid()
         Dim entries As New List(Of VelratoWhatsAppSessionLogEntry)()
@@ -520,7 +520,7 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
                 .OccurredAt = ReadDate(entry, "occurredAt")
             })
         Next
-        Return New VelratoWhatsAppSessionLogPage With {
+        Return New SilaWhatsAppSessionLogPage With {
             .CurrentPage = CInt(GetRequiredInt64(data, "currentPage")),
             .LastPage = CInt(GetRequiredInt64(data, "lastPage")),
             .PerPage = CInt(GetRequiredInt64(data, "perPage")),
@@ -546,7 +546,7 @@ Partial Friend NotInheritable Class VelratoCloudBrokerWhatsAppProvider
         Throw ResponseInvalid()
     End Function
 
-    Private Shared Function CreateUpdatePayload(request As VelratoWhatsAppSessionUpdateRequest) As JObject
+    Private Shared Function CreateUpdatePayload(request As SilaWhatsAppSessionUpdateRequest) As JObject
         ' A webhook field that is present rejects the request before any other check.
         If request.WebhookUrl IsNot Nothing OrElse request.WebhookEnabled.HasValue OrElse request.WebhookEvents IsNot Nothing Then
             Throw New ArgumentException("Webhook updates are disabled in this phase.", NameOf(request))

@@ -6,13 +6,13 @@ Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class VelratoCloudRuntime
-    Private Shared ReadOnly Store As New VelratoCloudBindingStore(Path.Combine(
+    Private Shared ReadOnly Store As New SilaCloudBindingStore(Path.Combine(
         Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData),
         "TelvaBex", "Cloud", "binding.dat"))
     Private Shared _binding As VelratoCloudBinding
     Private Shared ReadOnly RefreshGate As New Object()
     Private Shared ReadOnly SharedClientGate As New Object()
-    Private Shared _profile As VelratoCloudProfile
+    Private Shared _profile As SilaCloudProfile
     Private Shared _initialized As Boolean
     Private Shared _selected As String = ""
     Private Shared _loadFailure As Exception
@@ -61,7 +61,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
         _deviceAccessAge.Reset()
     End Sub
 
-    Private Shared Function HasDeviceAuthority(company As VelratoCloudCompany) As Boolean
+    Private Shared Function HasDeviceAuthority(company As SilaCloudCompany) As Boolean
         Return company IsNot Nothing AndAlso
             _deviceAccess IsNot Nothing AndAlso
             _deviceAccess.CompanyId = company.CompanyId AndAlso
@@ -73,7 +73,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
     End Function
 
     Private Shared Function BranchCompanyDenied(
-            company As VelratoCloudCompany,
+            company As SilaCloudCompany,
             authorityUtc As Date) As Boolean
         ' Expiry checks use >=, so a company is denied at the exact expiry instant. A trial with
         ' no expiry date, a Paid licence that is not a Subscription, and any unlisted lifecycle
@@ -94,13 +94,13 @@ Partial Public NotInheritable Class VelratoCloudRuntime
         End Select
     End Function
 
-    Private Shared Sub ObserveBranchCompanyDenials(profile As VelratoCloudProfile)
+    Private Shared Sub ObserveBranchCompanyDenials(profile As SilaCloudProfile)
         If profile Is Nothing OrElse profile.Companies Is Nothing Then Return
         ' A ServerUtc equal to Nothing means the default Date, and only then is the local clock
         ' used instead.
         Dim authorityUtc = If(profile.ServerUtc <> Nothing,
             profile.ServerUtc.ToUniversalTime(), Date.UtcNow)
-        For Each company As VelratoCloudCompany In profile.Companies
+        For Each company As SilaCloudCompany In profile.Companies
             If company Is Nothing OrElse Not BranchCompanyDenied(company, authorityUtc) Then
                 Continue For
             End If
@@ -148,7 +148,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
                 _deviceAccess.AuthorityUntilUtc
     End Function
 
-    Private Shared Sub ApplyDeviceAccess(company As VelratoCloudCompany, access As VelratoCloudDeviceAccess)
+    Private Shared Sub ApplyDeviceAccess(company As SilaCloudCompany, access As VelratoCloudDeviceAccess)
         If company Is Nothing OrElse access Is Nothing Then Return
         company.Features = access.Features
         company.LicenseKind = access.LicenseKind
@@ -204,7 +204,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
         Catch ex As Exception
             ' When the store cannot be read, the mode defaults to Online, regardless of saved
             ' local settings.
-            _binding = New VelratoCloudBinding With {.Mode = VelratoConnectionMode.Online}
+            _binding = New VelratoCloudBinding With {.Mode = SilaConnectionMode.Online}
             _loadFailure = ex
         End Try
     End Sub
@@ -215,7 +215,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
             ' touch the binding store.
             If Not SupportsOnline Then Return False
             Initialize()
-            Return SupportsOnline AndAlso _binding.Mode = VelratoConnectionMode.Online
+            Return SupportsOnline AndAlso _binding.Mode = SilaConnectionMode.Online
         End Get
     End Property
 
@@ -241,7 +241,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
         End Get
     End Property
 
-    Public Shared ReadOnly Property Profile As VelratoCloudProfile
+    Public Shared ReadOnly Property Profile As SilaCloudProfile
         Get
             If Not IsReady Then Throw New InvalidOperationException(
                 "لم يتم ربط الأونلاين بعد. افتح شاشة الاتصال.")
@@ -309,7 +309,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
         Dim result As New DataTable()
         result.Columns.Add("COMPANY", GetType(String))
         result.Columns.Add("databasename", GetType(String))
-        For Each company As VelratoCloudCompany In Profile.Companies
+        For Each company As SilaCloudCompany In Profile.Companies
             result.Rows.Add(company.CompanyName, company.DatabaseName)
         Next
         Return result
@@ -330,7 +330,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
             ' Credentials come from the device access grant, not from the tenant profile, when
             ' scoped access is in use.
             Return VelratoDocumentClassificationRuntime.ForConnection(VelratoCloudPolicy.ConnectionString(
-                New VelratoCloudProfile With {
+                New SilaCloudProfile With {
                     .TenantId = _deviceAccess.TenantId,
                     .SqlServer = _deviceAccess.SqlServer,
                     .SqlUser = _deviceAccess.SqlUser,
@@ -355,7 +355,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
     Public Shared Sub SelectOnlineMode()
         RequireVelratoOnline()
         Initialize()
-        CommitConnectionMode(VelratoConnectionMode.Online)
+        CommitConnectionMode(SilaConnectionMode.Online)
     End Sub
 
     Public Shared Function SelectLocalModeAsync(
@@ -366,11 +366,11 @@ Partial Public NotInheritable Class VelratoCloudRuntime
         ' The administrator password is required only once a device token exists.
         If IsBound AndAlso Not VelratoCloudPolicy.IsConnectionAdministrator(administratorPassword) _
             Then Throw New UnauthorizedAccessException("كلمة المرور غير صحيحة.")
-        CommitConnectionMode(VelratoConnectionMode.Local)
+        CommitConnectionMode(SilaConnectionMode.Local)
         Return Task.CompletedTask
     End Function
 
-    Private Shared Sub CommitConnectionMode(mode As VelratoConnectionMode)
+    Private Shared Sub CommitConnectionMode(mode As SilaConnectionMode)
         ' The binding is deep-copied through JSON and saved before it replaces _binding. If Save
         ' throws, the in-memory state stays unchanged.
         Dim nextBinding = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(
@@ -464,7 +464,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
         ' into the dictionary, and then the single fields are cleared.
         Dim result = JsonConvert.DeserializeObject(Of VelratoCloudBinding)(
             JsonConvert.SerializeObject(value))
-        If result.SavedAccounts Is Nothing Then result.SavedAccounts = New List(Of VelratoCloudSavedAccount)()
+        If result.SavedAccounts Is Nothing Then result.SavedAccounts = New List(Of SilaCloudSavedAccount)()
         If result.AccountEnrollmentNonces Is Nothing Then _
             result.AccountEnrollmentNonces = New Dictionary(Of String, String)()
         If Not String.IsNullOrWhiteSpace(result.AccountEnrollmentHash) AndAlso
@@ -495,14 +495,14 @@ Partial Public NotInheritable Class VelratoCloudRuntime
         ' Removing before adding keeps exactly one entry per account id, with the active one
         ' placed last.
         value.SavedAccounts.RemoveAll(Function(x) x.AccountId = value.ActiveAccountId)
-        value.SavedAccounts.Add(New VelratoCloudSavedAccount With {
+        value.SavedAccounts.Add(New SilaCloudSavedAccount With {
             .AccountId = value.ActiveAccountId,
             .TenantId = value.AccountTenantId,
             .CustomerName = If(String.IsNullOrWhiteSpace(value.AccountCustomerName), "العميل المرتبط", value.AccountCustomerName),
             .BindingJson = JsonConvert.SerializeObject(activeCopy)})
     End Sub
 
-    Private Shared Sub RememberVerifiedAccount(profile As VelratoCloudProfile)
+    Private Shared Sub RememberVerifiedAccount(profile As SilaCloudProfile)
         If profile.TenantId = Guid.Empty Then _
             Throw New InvalidOperationException("تعذر التحقق من هوية العميل.")
         ' An existing tenant binding can only be confirmed, never switched to a different tenant.
@@ -516,14 +516,14 @@ Partial Public NotInheritable Class VelratoCloudRuntime
         _binding = nextBinding
     End Sub
 
-    Public Shared Function SavedClients() As List(Of VelratoCloudSavedAccount)
+    Public Shared Function SavedClients() As List(Of SilaCloudSavedAccount)
         RequireVelratoOnline()
         Initialize()
         ' This works on a copy, so the checkpoint is not persisted. The returned entries leave out
         ' BindingJson.
         Dim value = CopyBinding(_binding)
         CheckpointAccount(value)
-        Return value.SavedAccounts.Select(Function(x) New VelratoCloudSavedAccount With {
+        Return value.SavedAccounts.Select(Function(x) New SilaCloudSavedAccount With {
             .AccountId = x.AccountId, .TenantId = x.TenantId, .CustomerName = x.CustomerName}).ToList()
     End Function
 
@@ -557,7 +557,7 @@ Partial Public NotInheritable Class VelratoCloudRuntime
         If _loadFailure IsNot Nothing Then Throw _loadFailure
     End Sub
 
-    Private Shared Sub CommitAccount(nextBinding As VelratoCloudBinding, profile As VelratoCloudProfile)
+    Private Shared Sub CommitAccount(nextBinding As VelratoCloudBinding, profile As SilaCloudProfile)
         ' The binding is saved first. If Save throws, nothing below runs and the current session
         ' is untouched. The profile may be Nothing, and then IsReady becomes False.
         Store.Save(nextBinding)
@@ -617,25 +617,25 @@ Partial Public NotInheritable Class VelratoCloudRuntime
 
     Public Shared Function AdministrationSnapshotAsync(
             password As String,
-            cancellation As CancellationToken) As Task(Of VelratoCloudAdministrationSnapshot)
+            cancellation As CancellationToken) As Task(Of SilaCloudAdministrationSnapshot)
         ' The password travels in the POST body, not in the route.
-        Return RequestAsync(Of VelratoCloudAdministrationSnapshot)(HttpMethod.Post,
+        Return RequestAsync(Of SilaCloudAdministrationSnapshot)(HttpMethod.Post,
             "v1/administration/snapshot", New With {.AdministrationPasswordValue = password}, cancellation, Nothing, Nothing)
     End Function
 
-    Public Shared Function PendingAdministration() As VelratoCloudAdministrationRequest
+    Public Shared Function PendingAdministration() As SilaCloudAdministrationRequest
         Initialize()
         If String.IsNullOrEmpty(_binding.PendingAdministrationJson) Then
             Return Nothing
         End If
-        Return JsonConvert.DeserializeObject(Of VelratoCloudAdministrationRequest)(
+        Return JsonConvert.DeserializeObject(Of SilaCloudAdministrationRequest)(
             _binding.PendingAdministrationJson)
     End Function
 
     Public Shared Function AdministrationStatusAsync(
             request As Guid,
-            cancellation As CancellationToken) As Task(Of VelratoCloudAdministrationInfo)
-        Return RequestAsync(Of VelratoCloudAdministrationInfo)(HttpMethod.Get,
+            cancellation As CancellationToken) As Task(Of SilaCloudAdministrationInfo)
+        Return RequestAsync(Of SilaCloudAdministrationInfo)(HttpMethod.Get,
                 "v1/administration/jobs/" & request.ToString(), Nothing, cancellation, Nothing, Nothing)
     End Function
 

@@ -151,7 +151,7 @@ Public NotInheritable Class VelratoCompanyBusinessRegistry
                 ' None of the four columns means the schema was never installed, which is a valid
                 ' startup state. A partial set, a wrong type or a NULL flag is treated as corrupt.
                 If presentCount = 0 Then
-                    startupState = New VelratoCompanyStartupIdentity(selectedRegistryKey, VelratoCompanyStartupIdentityStatus.LegacySchemaAbsent, Nothing)
+                    startupState = New VelratoCompanyStartupIdentity(selectedRegistryKey, SilaCompanyStartupIdentityStatus.LegacySchemaAbsent, Nothing)
                 ElseIf presentCount <> names.Length OrElse
                        reader.GetFieldType(ordinals(0)) IsNot GetType(Guid) OrElse
                        reader.GetFieldType(ordinals(1)) IsNot GetType(Guid) OrElse
@@ -187,7 +187,7 @@ Public NotInheritable Class VelratoCompanyBusinessRegistry
                         If grouped OrElse priorBusinessId.HasValue Then
                             Throw StaleAssociation()
                         End If
-                        startupState = New VelratoCompanyStartupIdentity(selectedRegistryKey, VelratoCompanyStartupIdentityStatus.LegacyIdentityUnassigned, Nothing)
+                        startupState = New VelratoCompanyStartupIdentity(selectedRegistryKey, SilaCompanyStartupIdentityStatus.LegacyIdentityUnassigned, Nothing)
                     Else
                         Dim businessId As Guid = reader.GetGuid(ordinals(0))
                         Dim associationId As Guid = reader.GetGuid(ordinals(1))
@@ -196,7 +196,7 @@ Public NotInheritable Class VelratoCompanyBusinessRegistry
                         End If
                         startupState = New VelratoCompanyStartupIdentity(
                             selectedRegistryKey,
-                            VelratoCompanyStartupIdentityStatus.EstablishedIdentity,
+                            SilaCompanyStartupIdentityStatus.EstablishedIdentity,
                             New VelratoCompanyBusinessIdentity(selectedRegistryKey, businessId, associationId, grouped, priorBusinessId))
                     End If
                 End If

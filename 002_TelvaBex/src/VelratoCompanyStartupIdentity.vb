@@ -3,13 +3,13 @@ Public NotInheritable Class VelratoCompanyStartupIdentity
     ''' Set once by the constructor, then read-only.
     ''' </summary>
     Public ReadOnly RegistryKey As String
-    Public ReadOnly Status As VelratoCompanyStartupIdentityStatus
+    Public ReadOnly Status As SilaCompanyStartupIdentityStatus
     Public ReadOnly Identity As VelratoCompanyBusinessIdentity
 
     ''' <summary>
     ''' Friend, so only this assembly creates instances. Identity may be Nothing.
     ''' </summary>
-    Friend Sub New(registryKey As String, status As VelratoCompanyStartupIdentityStatus, Optional identity As VelratoCompanyBusinessIdentity = Nothing)
+    Friend Sub New(registryKey As String, status As SilaCompanyStartupIdentityStatus, Optional identity As VelratoCompanyBusinessIdentity = Nothing)
         Me.RegistryKey = registryKey
         Me.Status = status
         Me.Identity = identity

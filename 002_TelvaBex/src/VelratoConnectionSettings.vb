@@ -8,7 +8,7 @@ Public NotInheritable Class VelratoConnectionSettings
     ' ===== لقطة الإعدادات المحلية =====
     ' عند تفعيل نسخة محلية تُوجَّه خصائص الاتصال (server_name/name_sa/pas_sa/
     ' Database/CnDataBase) إلى هذه اللقطة دون أن تُكتب في My.Settings.
-    Private Shared _localCopy As VelratoBranchLocalProfile
+    Private Shared _localCopy As SilaBranchLocalProfile
 
     ''' <summary>
     ''' True only while a snapshot is stored. While it is set, every routed getter prefers the
@@ -20,7 +20,7 @@ Public NotInheritable Class VelratoConnectionSettings
         End Get
     End Property
 
-    Public Shared ReadOnly Property LocalCopy() As VelratoBranchLocalProfile
+    Public Shared ReadOnly Property LocalCopy() As SilaBranchLocalProfile
         Get
             Return System.Threading.Volatile.Read(_localCopy)
         End Get
@@ -30,7 +30,7 @@ Public NotInheritable Class VelratoConnectionSettings
     ''' Keeps the result of profile.Copy() rather than the caller's instance. Nulls are rejected
     ''' because a null field is how the class means that no local copy is active.
     ''' </summary>
-    Public Shared Sub ActivateLocalCopy(ByVal profile As VelratoBranchLocalProfile)
+    Public Shared Sub ActivateLocalCopy(ByVal profile As SilaBranchLocalProfile)
         If profile Is Nothing Then Throw New ArgumentNullException("profile")
         System.Threading.Volatile.Write(_localCopy, profile.Copy())
     End Sub
@@ -45,7 +45,7 @@ Public NotInheritable Class VelratoConnectionSettings
 
     ' صدى: أثناء النسخة المحلية تُتجاهل الكتابة التي تطابق قيمة اللقطة
     ' (لا كتابة في القرص ولا خطأ). المقارنة تستخدم Ordinal.
-    Private Shared Function IsLocalEcho(ByVal value As String, ByVal localValue As System.Func(Of VelratoBranchLocalProfile, String)) As Boolean
+    Private Shared Function IsLocalEcho(ByVal value As String, ByVal localValue As System.Func(Of SilaBranchLocalProfile, String)) As Boolean
         ' Reads the field once so the null test and the compared value come from the same
         ' snapshot. A null value counts as "", and the comparison is case-sensitive, so "SRV1"
         ' against a snapshot "srv1" is not an echo and goes on to the normal write path.

@@ -7,7 +7,7 @@ Public NotInheritable Class VelratoPriorPolicyEvidence
     Public Property PolicyVersion As Integer?
     Public Property OldSchemaReadyAndMigrated As Boolean?
     Public Property BoundSubjectUserNo As Long
-    Public Property RoleFacts As New List(Of VelratoPriorPolicyRoleFacts)
+    Public Property RoleFacts As New List(Of SilaPriorPolicyRoleFacts)
     Public Property EligibleExactAllowKeys As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 End Class
 

@@ -23,7 +23,7 @@ Public NotInheritable Class VelratoDocumentClassificationBinding
                 If owner.IsDisposed OrElse editor.IsDisposed Then Exit Sub
                 Dim labeled As Boolean = VelratoDocumentClassification.LabelEnabled()
                 ' With labelling off, the picker gets Normal as its ceiling and is never editable.
-                editor.ApplyAccess(labeled, If(labeled, VelratoDocumentClassification.CurrentClearance(), VelratoDocumentClassificationLevel.Normal), labeled AndAlso canEdit.Invoke())
+                editor.ApplyAccess(labeled, If(labeled, VelratoDocumentClassification.CurrentClearance(), SilaDocumentClassificationLevel.Normal), labeled AndAlso canEdit.Invoke())
             End Sub
 
         ' Every watched control re-applies the access when it changes.
@@ -96,7 +96,7 @@ Public NotInheritable Class VelratoDocumentClassificationBinding
     ''' afterCommitted receives the stored level after a successful change. A failed change
     ''' reverts the picker and shows the reason in its note.
     ''' </summary>
-    Public Shared Sub Attach(ByVal owner As Form, ByVal editor As VelratoDocumentClassificationEditor, ByVal identity As Func(Of VelratoDocumentClassificationIdentity), ByVal readOnlyReason As Func(Of String), ByVal afterCommitted As Action(Of VelratoDocumentClassificationLevel), ParamArray ByVal watched As Control())
+    Public Shared Sub Attach(ByVal owner As Form, ByVal editor As VelratoDocumentClassificationEditor, ByVal identity As Func(Of VelratoDocumentClassificationIdentity), ByVal readOnlyReason As Func(Of String), ByVal afterCommitted As Action(Of SilaDocumentClassificationLevel), ParamArray ByVal watched As Control())
         If owner Is Nothing OrElse editor Is Nothing OrElse identity Is Nothing Then Throw New ArgumentNullException()
 
         ' This is captured at the first edit and consumed by commit.
@@ -140,7 +140,7 @@ Public NotInheritable Class VelratoDocumentClassificationBinding
             Sub()
                 If owner.IsDisposed OrElse editor.IsDisposed Then Exit Sub
                 Dim labeled As Boolean = VelratoDocumentClassification.LabelEnabled()
-                Dim current As VelratoDocumentClassificationLevel = If(labeled, VelratoDocumentClassification.CurrentClearance(), VelratoDocumentClassificationLevel.Normal)
+                Dim current As SilaDocumentClassificationLevel = If(labeled, VelratoDocumentClassification.CurrentClearance(), SilaDocumentClassificationLevel.Normal)
                 Dim doc As VelratoDocumentClassificationIdentity = liveIdentity()
                 Dim why As String = If(labeled, reason(doc), "")
                 ' Editing is allowed only with labelling on and no reason to lock; the reason is
@@ -153,7 +153,7 @@ Public NotInheritable Class VelratoDocumentClassificationBinding
         Dim commit As Action =
             Sub()
                 If owner.IsDisposed OrElse editor.IsDisposed OrElse Not editor.HasPendingCommit Then Exit Sub
-                Dim level As VelratoDocumentClassificationLevel = editor.PendingLevel
+                Dim level As SilaDocumentClassificationLevel = editor.PendingLevel
                 ' The pending capture is consumed with its reading, so it never reaches the
                 ' next call.
                 Dim stored As VelratoDocumentClassificationIdentity = If(pendingIdentity, liveIdentity())
@@ -216,7 +216,7 @@ Public NotInheritable Class VelratoDocumentClassificationBinding
                     If current IsNot Nothing AndAlso Not current.IsNew Then
                         ' A level the user is still picking is not overwritten by the stored one.
                         If wasNew AndAlso Not editor.HasPendingCommit Then
-                            Dim storedLevel As VelratoDocumentClassificationLevel = VelratoDocumentClassificationChange.ReadStoredLevel(current)
+                            Dim storedLevel As SilaDocumentClassificationLevel = VelratoDocumentClassificationChange.ReadStoredLevel(current)
                             ' The display is only ever raised here, never lowered.
                             If storedLevel > editor.Level Then
                                 editor.Level = storedLevel

@@ -17,15 +17,15 @@ Public Class VelratoDocumentClassificationEditor
 #Region "الحالة"
 
     Private configuring As Boolean
-    Private clearance As VelratoDocumentClassificationLevel
+    Private clearance As SilaDocumentClassificationLevel
     Private applied As Boolean
     Private enabledByLabel As Boolean
     Private editable As Boolean
     Private readOnlyText As String = ""
     Private aboveRaised As Boolean
     Private pending As Boolean
-    Private pendingTarget As VelratoDocumentClassificationLevel
-    Private committed As VelratoDocumentClassificationLevel
+    Private pendingTarget As SilaDocumentClassificationLevel
+    Private committed As SilaDocumentClassificationLevel
 
 #End Region
 
@@ -37,12 +37,12 @@ Public Class VelratoDocumentClassificationEditor
 
     ''' <summary>درجة السرية، بما فيها اختيار لم يُكتَب بعد.
     ''' عند كتابتها برمجياً يُطلَب أولاً حفظ أي اختيار معلَّق.</summary>
-    Public Property Level As VelratoDocumentClassificationLevel
+    Public Property Level As SilaDocumentClassificationLevel
         Get
             ' No selection (-1) reads as level 0.
             Return VelratoDocumentClassification.Parse(Math.Max(0, DocumentClassification.SelectedIndex))
         End Get
-        Set(ByVal value As VelratoDocumentClassificationLevel)
+        Set(ByVal value As SilaDocumentClassificationLevel)
             ' The parsed result is discarded; this runs before any state changes.
             VelratoDocumentClassification.Parse(CInt(CByte(value)))
             ' A pending choice is handed out for writing before it is overwritten. Handlers still
@@ -68,7 +68,7 @@ Public Class VelratoDocumentClassificationEditor
     End Property
 
     ''' <summary>آخر درجة أُقِرَّت.</summary>
-    Public ReadOnly Property CommittedLevel As VelratoDocumentClassificationLevel
+    Public ReadOnly Property CommittedLevel As SilaDocumentClassificationLevel
         Get
             Return committed
         End Get
@@ -82,7 +82,7 @@ Public Class VelratoDocumentClassificationEditor
     End Property
 
     ''' <summary>الاختيار المُعلَّق الذي لم يُكتَب بعد.</summary>
-    Public ReadOnly Property PendingLevel As VelratoDocumentClassificationLevel
+    Public ReadOnly Property PendingLevel As SilaDocumentClassificationLevel
         Get
             Return pendingTarget
         End Get
@@ -107,12 +107,12 @@ Public Class VelratoDocumentClassificationEditor
 
     ''' <summary>يُطبَّق التفويض: درجة الاطلاع العليا والقدرة على تغيير
     ''' درجة السرية. من لا يملك الاطلاع على السري لا يُغيّر درجة مستند.</summary>
-    Public Sub ApplyAccess(ByVal enabled As Boolean, ByVal maximum As VelratoDocumentClassificationLevel, ByVal canEdit As Boolean)
+    Public Sub ApplyAccess(ByVal enabled As Boolean, ByVal maximum As SilaDocumentClassificationLevel, ByVal canEdit As Boolean)
         ApplyAccess(enabled, maximum, canEdit, "")
     End Sub
 
     ''' <summary>ومع نص يفسِّر في النصيحة سبب تعذّر التغيير.</summary>
-    Public Sub ApplyAccess(ByVal enabled As Boolean, ByVal maximum As VelratoDocumentClassificationLevel, ByVal canEdit As Boolean,
+    Public Sub ApplyAccess(ByVal enabled As Boolean, ByVal maximum As SilaDocumentClassificationLevel, ByVal canEdit As Boolean,
                            ByVal readOnlyReason As String)
         VelratoDocumentClassification.Parse(CInt(CByte(maximum)))
         clearance = maximum
@@ -141,7 +141,7 @@ Public Class VelratoDocumentClassificationEditor
     End Sub
 
     ''' <summary>يُقبَل الاختيار بعد كتابته.</summary>
-    Public Sub AcceptCommitted(ByVal stored As VelratoDocumentClassificationLevel)
+    Public Sub AcceptCommitted(ByVal stored As SilaDocumentClassificationLevel)
         CommitTimer.Stop()
         pending = False
         ' Pending is cleared first, so the Level setter does not raise CommitRequested again for
@@ -180,7 +180,7 @@ Public Class VelratoDocumentClassificationEditor
 
     ''' <summary>الدرجة التالية ضمن حدّ الصلاحية: النقر يرقّي ويعود إلى الأدنى
     ''' إذا بلغ الحدّ.</summary>
-    Public Function NextLevel(ByVal current As VelratoDocumentClassificationLevel) As VelratoDocumentClassificationLevel
+    Public Function NextLevel(ByVal current As SilaDocumentClassificationLevel) As SilaDocumentClassificationLevel
         Dim top As Integer = CByte(clearance)
         ' Clearance 0 cannot cycle, so the level stays as it is.
         If top <= 0 Then Return current
@@ -192,7 +192,7 @@ Public Class VelratoDocumentClassificationEditor
 
     ''' <summary>يختار الدرجة كما يفعل النقر أو القائمة، ويُؤكَّد الاختيار
     ''' بانتهاء المؤقت.</summary>
-    Public Sub PerformUserChoice(ByVal level As VelratoDocumentClassificationLevel)
+    Public Sub PerformUserChoice(ByVal level As SilaDocumentClassificationLevel)
         ChooseByUser(level)
     End Sub
 
@@ -218,7 +218,7 @@ Public Class VelratoDocumentClassificationEditor
         Dim popup As New DevExpress.Utils.Menu.DXPopupMenu(CType(Nothing, DevExpress.Utils.DPI.ScaleHelper))
         ' Fixed at three levels, matching the three combo items and icons.
         For idx As Integer = 0 To 2
-            Dim level As VelratoDocumentClassificationLevel = VelratoDocumentClassification.Parse(idx)
+            Dim level As SilaDocumentClassificationLevel = VelratoDocumentClassification.Parse(idx)
             Dim item As DevExpress.Utils.Menu.DXMenuCheckItem = New DevExpress.Utils.Menu.DXMenuCheckItem(VelratoDocumentClassification.Caption(level))
             item.Checked = (level = Me.Level)
             ' level is declared inside the loop, so each item's handler keeps its own level.
@@ -233,7 +233,7 @@ Public Class VelratoDocumentClassificationEditor
     End Sub
 
     ''' <summary>اختيار المستخدم يُؤكَّد بعد توقف قصير، فلا يُكتَب كل ضغطة.</summary>
-    Private Sub ChooseByUser(ByVal target As VelratoDocumentClassificationLevel)
+    Private Sub ChooseByUser(ByVal target As SilaDocumentClassificationLevel)
         ' Choosing the current level is ignored, so the timer is not restarted and no edit is
         ' raised.
         If Not enabledByLabel OrElse Not editable OrElse CByte(target) > CByte(clearance) OrElse target = Level Then Exit Sub
@@ -288,7 +288,7 @@ Public Class VelratoDocumentClassificationEditor
 #Region "الرسم"
 
     Private Sub ShowLevelIcon()
-        Dim level As VelratoDocumentClassificationLevel = Me.Level
+        Dim level As SilaDocumentClassificationLevel = Me.Level
         Dim idx As Integer = CByte(level)
         If ClassificationIcons.Count > idx Then LevelButton.ImageOptions.SvgImage = ClassificationIcons(idx)
         Dim caption As String = "درجة السرية: " & VelratoDocumentClassification.Caption(level)

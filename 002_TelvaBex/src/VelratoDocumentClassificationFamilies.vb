@@ -21,7 +21,7 @@ Friend NotInheritable Class VelratoDocumentClassificationFamilies
     ''' <summary>
     ''' The wire value of the picker is any value; this turns it into the level.
     ''' </summary>
-    Friend Shared Function ToLevel(ByVal value As Object) As VelratoDocumentClassificationLevel
+    Friend Shared Function ToLevel(ByVal value As Object) As SilaDocumentClassificationLevel
         Return VelratoDocumentClassification.Parse(value)
     End Function
 
@@ -90,13 +90,13 @@ Friend NotInheritable Class VelratoDocumentClassificationFamilies
     ''' The read of a document's own level: Normal whenever the key, the row or its
     ''' classification column is absent.
     ''' </summary>
-    Friend Shared Function ReadLevel(ByVal table As String, ByVal keyColumn As String, ByVal keyValue As Long) As VelratoDocumentClassificationLevel
+    Friend Shared Function ReadLevel(ByVal table As String, ByVal keyColumn As String, ByVal keyValue As Long) As SilaDocumentClassificationLevel
         ' A key of 0 or below is an unsaved document, so there is no row to read.
-        If keyValue <= 0 Then Return VelratoDocumentClassificationLevel.Normal
+        If keyValue <= 0 Then Return SilaDocumentClassificationLevel.Normal
         ' The column is checked first because a SELECT naming a missing column would fail rather
         ' than return nothing.
         If Not TelvaBexModule.OBJ.CheckRecordExsist("SELECT 1 FROM sys.columns WHERE object_id=OBJECT_ID(N'dbo." & table & "',N'U') AND name=N'DocumentClassification'") Then _
-            Return VelratoDocumentClassificationLevel.Normal
+            Return SilaDocumentClassificationLevel.Normal
         Dim raw As String = Convert.ToString(TelvaBexModule.OBJ.GetValue("SELECT TOP(1) ISNULL(DocumentClassification,0) AS Level FROM dbo." & table & " WHERE " & keyColumn & "=" & keyValue.ToString(CultureInfo.InvariantCulture), "Level"), CultureInfo.InvariantCulture)
         ' An empty result means no row was found, which reads as 0.
         Return VelratoDocumentClassification.Parse(If(String.IsNullOrWhiteSpace(raw), "0", raw))

@@ -47,8 +47,8 @@ End Class
 Public NotInheritable Class VelratoDocumentClassificationChangeResult
 
     Public Property Ok As Boolean
-    Public Property OldLevel As VelratoDocumentClassificationLevel
-    Public Property StoredLevel As VelratoDocumentClassificationLevel
+    Public Property OldLevel As SilaDocumentClassificationLevel
+    Public Property StoredLevel As SilaDocumentClassificationLevel
     Public Property FollowersChanged As Integer
 
     ''' <summary>The text to show the user about the change or its failure.</summary>

@@ -30,7 +30,7 @@ Friend NotInheritable Class VelratoDocumentClassificationRuntime
     ''' </summary>
     Friend Shared Sub StartAuthenticated()
         StopCurrent()
-        If Not VelratoDocumentClassification.LabelEnabled() OrElse VelratoDocumentClassification.CurrentClearance() = VelratoDocumentClassificationLevel.TopSecret OrElse TelvaBexModule.OBJ Is Nothing OrElse TelvaBexModule.OBJ.SQLconn Is Nothing Then Return
+        If Not VelratoDocumentClassification.LabelEnabled() OrElse VelratoDocumentClassification.CurrentClearance() = SilaDocumentClassificationLevel.TopSecret OrElse TelvaBexModule.OBJ Is Nothing OrElse TelvaBexModule.OBJ.SQLconn Is Nothing Then Return
 
         Dim source = TelvaBexModule.OBJ.SQLconn.ConnectionString
         Dim actor = VelratoWorkspaceAuthorizationService.CurrentUserNumber()

@@ -102,7 +102,7 @@ Public NotInheritable Class VelratoDocumentEditState
 
     Private Shared Sub Deliver(owner As Form, info As EditInfo, text As String)
         If TestObserver IsNot Nothing Then TestObserver(text)
-        Dim bar As VelratoSaveStatusBar = FindStatusBar(owner)
+        Dim bar As SilaSaveStatusBar = FindStatusBar(owner)
         ' The status bar is non-modal, so Showing is not needed on that path.
         If bar IsNot Nothing Then
             bar.ShowHint(text)
@@ -154,9 +154,9 @@ Public NotInheritable Class VelratoDocumentEditState
         Return ""
     End Function
 
-    Private Shared Function FindStatusBar(parent As Control) As VelratoSaveStatusBar
+    Private Shared Function FindStatusBar(parent As Control) As SilaSaveStatusBar
         For Each ctrl As Control In parent.Controls
-            Dim bar As VelratoSaveStatusBar = TryCast(ctrl, VelratoSaveStatusBar)
+            Dim bar As SilaSaveStatusBar = TryCast(ctrl, SilaSaveStatusBar)
             If bar IsNot Nothing Then Return bar
             bar = FindStatusBar(ctrl)
             If bar IsNot Nothing Then Return bar
@@ -302,7 +302,7 @@ Public NotInheritable Class VelratoDocumentEditState
                     buttons.Clear()
                     ' Lets the same hint show again after a later lock.
                     info.LastKey = ""
-                    Dim bar As VelratoSaveStatusBar = FindStatusBar(owner)
+                    Dim bar As SilaSaveStatusBar = FindStatusBar(owner)
                     If bar IsNot Nothing Then bar.ClearHint()
                 Finally
                     applying = False

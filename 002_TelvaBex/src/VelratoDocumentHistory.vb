@@ -23,7 +23,7 @@ Public NotInheritable Class VelratoDocumentHistoryRequest
     Public Property SheetID As Long
     Public Property DocumentID As Long
     Public Property Title As String
-    Public Property Stamps As VelratoDocumentHistoryStamps
+    Public Property Stamps As SilaDocumentHistoryStamps
     Public Property DateFormat As String
 
 End Class
@@ -82,7 +82,7 @@ Public NotInheritable Class VelratoDocumentHistory
     ''' استعادة تركيز النافذة. الضغط يفتح النافذة المنبثقة برقم المستند الحالي.
     ''' يُرجع Nothing لفقدان مدخل أو غياب الصلاحية.
     ''' </summary>
-    Public Shared Function Attach(owner As Form, panel As Control, sheet As Func(Of Long), id As Func(Of Long), title As Func(Of String), stamps As VelratoDocumentHistoryStamps, ParamArray refreshOn() As Control) As SimpleButton
+    Public Shared Function Attach(owner As Form, panel As Control, sheet As Func(Of Long), id As Func(Of Long), title As Func(Of String), stamps As SilaDocumentHistoryStamps, ParamArray refreshOn() As Control) As SimpleButton
         ' title and stamps may be Nothing: the title falls back to an empty string and a
         ' missing stamp source skips the stamp query.
         If owner Is Nothing OrElse panel Is Nothing OrElse sheet Is Nothing OrElse id Is Nothing Then Return Nothing
@@ -163,18 +163,18 @@ Public NotInheritable Class VelratoDocumentHistory
     End Function
 
     ''' <summary>جدول الأختام لكل نوع شيت وعمود رقم المستند فيه؛ غير ذلك بلا جدول أختام.</summary>
-    Private Shared Function StampSource(stamps As VelratoDocumentHistoryStamps, ByRef idColumn As String) As String
+    Private Shared Function StampSource(stamps As SilaDocumentHistoryStamps, ByRef idColumn As String) As String
         ' The table and column names returned here are concatenated into the SQL text, so they
         ' come only from these literals. An empty table name means the sheet type has no stamp
         ' query.
         Select Case stamps
-            Case VelratoDocumentHistoryStamps.Invoice
+            Case SilaDocumentHistoryStamps.Invoice
                 idColumn = "FatoraID" : Return "TblFatora"
-            Case VelratoDocumentHistoryStamps.Receipt
+            Case SilaDocumentHistoryStamps.Receipt
                 idColumn = "EsalID" : Return "TblEsal"
-            Case VelratoDocumentHistoryStamps.Journal
+            Case SilaDocumentHistoryStamps.Journal
                 idColumn = "DocumentID" : Return "TblQaidNo"
-            Case VelratoDocumentHistoryStamps.FinancialVoucher
+            Case SilaDocumentHistoryStamps.FinancialVoucher
                 idColumn = "FinancialTxnID" : Return "TblFinancialTxn"
             Case Else
                 idColumn = "" : Return ""
@@ -322,7 +322,7 @@ Public NotInheritable Class VelratoDocumentHistory
     End Function
 
     ''' <summary>يفتح نافذة سجل الحركة برقم المستند.</summary>
-    Public Shared Sub Open(owner As IWin32Window, sheet As Long, id As Long, title As String, stamps As VelratoDocumentHistoryStamps)
+    Public Shared Sub Open(owner As IWin32Window, sheet As Long, id As Long, title As String, stamps As SilaDocumentHistoryStamps)
         ' A document without a positive sheet and number opens nothing and shows no message.
         If sheet <= 0 OrElse id <= 0 Then Return
         ' Permission is checked again here because Attach can return an existing button

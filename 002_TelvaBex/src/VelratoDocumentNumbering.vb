@@ -202,7 +202,7 @@ Public NotInheritable Class VelratoDocumentNumbering
         ' A branch marker in the classic number is replaced by the serial after the newest
         ' real number.
         If allocated Is Nothing AndAlso VelratoBranchNumbering.IsMarked(classicNumber) Then
-            Return VelratoTreeNumbering.GetNextSerial(LastSkippingMarked(sheetId, classicNumber))
+            Return SilaTreeNumbering.GetNextSerial(LastSkippingMarked(sheetId, classicNumber))
         End If
         Return If(allocated, classicNumber)
     End Function
@@ -218,7 +218,7 @@ Public NotInheritable Class VelratoDocumentNumbering
         End If
         Dim counter = TryAllocate(connection, transaction, sheetId, documentDate)
         If counter Is Nothing AndAlso VelratoBranchNumbering.IsMarked(classicNumber) Then
-            Return VelratoTreeNumbering.GetNextSerial(LastSkippingMarked(connection, transaction, sheetId, classicNumber, 0))
+            Return SilaTreeNumbering.GetNextSerial(LastSkippingMarked(connection, transaction, sheetId, classicNumber, 0))
         End If
         Return If(counter, classicNumber)
     End Function
@@ -404,7 +404,7 @@ Public NotInheritable Class VelratoDocumentNumbering
                 Dim last As String = If(value Is Nothing OrElse IsDBNull(value), "",
                                         Convert.ToString(value, CultureInfo.InvariantCulture))
                 If VelratoBranchNumbering.IsMarked(last) Then last = LastSkippingMarked(connection, transaction, sheetId, last, documentId)
-                first = VelratoTreeNumbering.GetNextSerial(last)
+                first = SilaTreeNumbering.GetNextSerial(last)
             End Using
             ' With no earlier number to follow, the classic serial starts at "1".
             If String.IsNullOrWhiteSpace(first) Then first = "1"
@@ -415,7 +415,7 @@ Public NotInheritable Class VelratoDocumentNumbering
             ' Deleted records are counted too, so a deleted document's number is never
             ' reissued. A result of -1 (unknown type) is accepted as free.
             If NumberUsed(connection, transaction, sheetId, number, documentId, Nothing, True) <> 1 Then Return number
-            number = If(dbNumbering, TryAllocate(connection, transaction, sheetId), VelratoTreeNumbering.GetNextSerial(number))
+            number = If(dbNumbering, TryAllocate(connection, transaction, sheetId), SilaTreeNumbering.GetNextSerial(number))
             ' A blank next number ends the search, and the method then throws as if the 500
             ' attempts were used up.
             If String.IsNullOrWhiteSpace(number) Then Exit For

@@ -293,7 +293,7 @@ Public NotInheritable Class VelratoDocumentStateMark
         Try
             ' Keep printing/action commands synchronized with the same form identity
             ' used by the visible badge.
-            VelratoSaveStatusBar.RefreshForOwner(If(info.Target Is Nothing, Nothing, info.Target.FindForm()))
+            SilaSaveStatusBar.RefreshForOwner(If(info.Target Is Nothing, Nothing, info.Target.FindForm()))
             Dim word = EffectiveWord(info)
             ' The badge has one locked look, so the combined state is shown as plain locked.
             ' Posted and empty hide the badge.

@@ -128,7 +128,7 @@ End Class
 ''' unlike the snake_case plan types.
 ''' </summary>
 Public Class VelratoResolutionResult
-    Public Property Plan As VelratoQueryPlan = Nothing
+    Public Property Plan As SilaQueryPlan = Nothing
 
     Public Property HasAmbiguity As Boolean = False
 

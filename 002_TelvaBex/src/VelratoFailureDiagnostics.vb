@@ -20,7 +20,7 @@ Public NotInheritable Class VelratoFailureDiagnostics
     ''' Called after the record is stored in Recent. Its exceptions are swallowed, so a faulty
     ''' observer cannot stop Capture from returning.
     ''' </summary>
-    Public Shared Property CapturedObserver As Action(Of VelratoFailureRecord, String)
+    Public Shared Property CapturedObserver As Action(Of SilaFailureRecord, String)
     ''' <summary>مزوّد دليل يُلحق بملف التشخيص قبل حفظه</summary>
     Public Shared Property OperationEvidenceProvider As Func(Of String)
     Private Shared ReadOnly RecentSync As New Object()
@@ -28,7 +28,7 @@ Public NotInheritable Class VelratoFailureDiagnostics
     ''' Recent and RecentOrder are only touched inside SyncLock RecentSync. The queue keeps
     ''' insertion order so the oldest reference can be evicted once there are more than 32.
     ''' </summary>
-    Private Shared ReadOnly Recent As New Dictionary(Of String, VelratoFailureRecord)(StringComparer.OrdinalIgnoreCase)
+    Private Shared ReadOnly Recent As New Dictionary(Of String, SilaFailureRecord)(StringComparer.OrdinalIgnoreCase)
     Private Shared ReadOnly RecentOrder As New Queue(Of String)()
     ''' <summary>
     ''' The hash is computed at most once per process. If reading the assembly fails, "UNAVAILABLE"
@@ -368,8 +368,8 @@ Public NotInheritable Class VelratoFailureDiagnostics
 
     Public Shared Function Capture(failure As Exception, stage As String,
         Optional safeDiagnostic As String = "",
-        Optional preferredFolder As String = Nothing) As VelratoFailureRecord
-        Dim report = New VelratoFailureRecord()
+        Optional preferredFolder As String = Nothing) As SilaFailureRecord
+        Dim report = New SilaFailureRecord()
         report.Reference = Guid.NewGuid().ToString("N")
         Dim record = report
         Dim text As New StringBuilder()
@@ -496,13 +496,13 @@ Public NotInheritable Class VelratoFailureDiagnostics
         Return record
     End Function
 
-    Friend Shared Function FindRecent(reference As String) As VelratoFailureRecord
+    Friend Shared Function FindRecent(reference As String) As SilaFailureRecord
         Dim parsed As Guid
         ' Only the 32-hex "N" form is accepted, which also keeps wildcard and path characters out
         ' of the GetFiles pattern below.
         If Not Guid.TryParseExact(reference, "N", parsed) Then Return Nothing
         SyncLock RecentSync
-            Dim exact As VelratoFailureRecord = Nothing
+            Dim exact As SilaFailureRecord = Nothing
             If Recent.TryGetValue(reference, exact) Then Return CopyRecord(exact)
         End SyncLock
         Try
@@ -519,7 +519,7 @@ Public NotInheritable Class VelratoFailureDiagnostics
                     ' يُقبل الملف إن بدأ برأس التشخيص وحمل المرجع نفسه.
                     If text.StartsWith("Velrato diagnostic /", StringComparison.Ordinal) AndAlso
                         text.IndexOf("Reference=" & reference, StringComparison.OrdinalIgnoreCase) >= 0 Then
-                        Return New VelratoFailureRecord With {.Reference = reference, .Text = text, .FilePath = candidate}
+                        Return New SilaFailureRecord With {.Reference = reference, .Text = text, .FilePath = candidate}
                     End If
                 Next
             Next
@@ -602,9 +602,9 @@ Public NotInheritable Class VelratoFailureDiagnostics
     ''' <summary>
     ''' Copies the four properties into a new record. Nothing returns Nothing.
     ''' </summary>
-    Private Shared Function CopyRecord([record] As VelratoFailureRecord) As VelratoFailureRecord
+    Private Shared Function CopyRecord([record] As SilaFailureRecord) As SilaFailureRecord
         If [record] Is Nothing Then Return Nothing
-        Return New VelratoFailureRecord With {
+        Return New SilaFailureRecord With {
             .Reference = [record].Reference,
             .Text = [record].Text,
             .FilePath = [record].FilePath,

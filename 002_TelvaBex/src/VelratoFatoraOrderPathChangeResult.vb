@@ -6,16 +6,16 @@ Public NotInheritable Class VelratoFatoraOrderPathChangeResult
     ''' Both statuses are nullable. The database allows a path with no status, and a first history
     ''' entry has no previous status.
     ''' </summary>
-    Public Property Outcome As VelratoFatoraOrderPathChangeOutcome
+    Public Property Outcome As SilaFatoraOrderPathChangeOutcome
     Public Property OrderPathID As Long?
 
     ''' <summary>
     ''' الحالة السابقة المحفوظة قبل التغيير.
     ''' </summary>
-    Public Property PreviousStatus As VelratoFatoraOrderPathStatus?
+    Public Property PreviousStatus As SilaFatoraOrderPathStatus?
 
     ''' <summary>
     ''' الحالة الجديدة بعد اكتمال التغيير أو الحالة الحالية بعد تعطيله.
     ''' </summary>
-    Public Property CurrentStatus As VelratoFatoraOrderPathStatus?
+    Public Property CurrentStatus As SilaFatoraOrderPathStatus?
 End Class

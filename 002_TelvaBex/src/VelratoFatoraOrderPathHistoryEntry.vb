@@ -10,12 +10,12 @@ Public NotInheritable Class VelratoFatoraOrderPathHistoryEntry
     ''' <summary>
     ''' الحالة السابقة إن وجدت.
     ''' </summary>
-    Public Property PreviousStatus As VelratoFatoraOrderPathStatus?
+    Public Property PreviousStatus As SilaFatoraOrderPathStatus?
 
     ''' <summary>
     ''' الحالة الجديدة.
     ''' </summary>
-    Public Property NewStatus As VelratoFatoraOrderPathStatus
+    Public Property NewStatus As SilaFatoraOrderPathStatus
 
     ''' <summary>
     ''' تاريخ ووقت التغيير.

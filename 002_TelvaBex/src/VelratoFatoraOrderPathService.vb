@@ -17,12 +17,12 @@ Public NotInheritable Class VelratoFatoraOrderPathService
         _connectionString = connectionString
     End Sub
 
-    Public Shared Function GetStatusCaption(status As VelratoFatoraOrderPathStatus) As String
+    Public Shared Function GetStatusCaption(status As SilaFatoraOrderPathStatus) As String
         Select Case status
-            Case VelratoFatoraOrderPathStatus.Received : Return "تم استلام الطلب"
-            Case VelratoFatoraOrderPathStatus.UnderReview : Return "قيد المراجعة"
-            Case VelratoFatoraOrderPathStatus.Confirmed : Return "تم التأكيد"
-            Case VelratoFatoraOrderPathStatus.Delivered : Return "تم التوصيل"
+            Case SilaFatoraOrderPathStatus.Received : Return "تم استلام الطلب"
+            Case SilaFatoraOrderPathStatus.UnderReview : Return "قيد المراجعة"
+            Case SilaFatoraOrderPathStatus.Confirmed : Return "تم التأكيد"
+            Case SilaFatoraOrderPathStatus.Delivered : Return "تم التوصيل"
             ' Values outside 1 to 4 get an empty caption rather than an exception.
             Case Else : Return ""
         End Select
@@ -67,7 +67,7 @@ Public NotInheritable Class VelratoFatoraOrderPathService
                                 snapshot.History.Add(New VelratoFatoraOrderPathHistoryEntry With {
                                     .HistoryID = reader.GetInt64(0),
                                     .PreviousStatus = ReadNullableStatus(reader, 1),
-                                    .NewStatus = CType(reader.GetByte(2), VelratoFatoraOrderPathStatus),
+                                    .NewStatus = CType(reader.GetByte(2), SilaFatoraOrderPathStatus),
                                     .ChangedAt = reader.GetDateTime(3),
                                     .ChangedByUserNo = reader.GetInt64(4),
                                     .ChangedByUserName = reader.GetString(5)
@@ -84,17 +84,17 @@ Public NotInheritable Class VelratoFatoraOrderPathService
         Return snapshot
     End Function
 
-    Public Function TryChange(documentType As Long, fatoraId As Long, targetStatus As VelratoFatoraOrderPathStatus, userNo As Long) As VelratoFatoraOrderPathChangeResult
+    Public Function TryChange(documentType As Long, fatoraId As Long, targetStatus As SilaFatoraOrderPathStatus, userNo As Long) As VelratoFatoraOrderPathChangeResult
         Return TryChangeCore(documentType, fatoraId, targetStatus, userNo, Nothing, False)
     End Function
 
-    Public Function TryChange(documentType As Long, fatoraId As Long, targetStatus As VelratoFatoraOrderPathStatus, userNo As Long, expectedCurrentStatus As VelratoFatoraOrderPathStatus?) As VelratoFatoraOrderPathChangeResult
+    Public Function TryChange(documentType As Long, fatoraId As Long, targetStatus As SilaFatoraOrderPathStatus, userNo As Long, expectedCurrentStatus As SilaFatoraOrderPathStatus?) As VelratoFatoraOrderPathChangeResult
         Return TryChangeCore(documentType, fatoraId, targetStatus, userNo, expectedCurrentStatus, True)
     End Function
 
-    Private Function TryChangeCore(documentType As Long, fatoraId As Long, targetStatus As VelratoFatoraOrderPathStatus, userNo As Long, expectedCurrentStatus As VelratoFatoraOrderPathStatus?, enforceExpectedStatus As Boolean) As VelratoFatoraOrderPathChangeResult
+    Private Function TryChangeCore(documentType As Long, fatoraId As Long, targetStatus As SilaFatoraOrderPathStatus, userNo As Long, expectedCurrentStatus As SilaFatoraOrderPathStatus?, enforceExpectedStatus As Boolean) As VelratoFatoraOrderPathChangeResult
         If Not IsValidStatus(targetStatus) Then
-            Return New VelratoFatoraOrderPathChangeResult With {.Outcome = VelratoFatoraOrderPathChangeOutcome.InvalidStatus}
+            Return New VelratoFatoraOrderPathChangeResult With {.Outcome = SilaFatoraOrderPathChangeOutcome.InvalidStatus}
         End If
 
         Using connection As New SqlConnection(_connectionString)
@@ -108,19 +108,19 @@ Public NotInheritable Class VelratoFatoraOrderPathService
                     If lockedInvoice Is Nothing Then
                         ' Nothing has been written at this point, so rolling back only releases
                         ' the invoice lock.
-                        Return FinishChange(transaction, VelratoFatoraOrderPathChangeOutcome.NotFound)
+                        Return FinishChange(transaction, SilaFatoraOrderPathChangeOutcome.NotFound)
                     End If
 
                     If lockedInvoice.IsDeleted Then
-                        Return FinishChange(transaction, VelratoFatoraOrderPathChangeOutcome.DeletedDocument)
+                        Return FinishChange(transaction, SilaFatoraOrderPathChangeOutcome.DeletedDocument)
                     End If
 
                     Dim actor = LoadAuthorizedActor(connection, transaction, userNo)
                     If actor Is Nothing Then
-                        Return FinishChange(transaction, VelratoFatoraOrderPathChangeOutcome.PermissionDenied)
+                        Return FinishChange(transaction, SilaFatoraOrderPathChangeOutcome.PermissionDenied)
                     End If
 
-                    Dim previousStatus As VelratoFatoraOrderPathStatus? = Nothing
+                    Dim previousStatus As SilaFatoraOrderPathStatus? = Nothing
                     Dim orderPathId As Long
                     If lockedInvoice.OrderPathID.HasValue Then
                         orderPathId = lockedInvoice.OrderPathID.Value
@@ -140,7 +140,7 @@ Public NotInheritable Class VelratoFatoraOrderPathService
                     If enforceExpectedStatus AndAlso Not NullableStatusesEqual(previousStatus, expectedCurrentStatus) Then
                         transaction.Rollback()
                         Return New VelratoFatoraOrderPathChangeResult With {
-                            .Outcome = VelratoFatoraOrderPathChangeOutcome.StateConflict,
+                            .Outcome = SilaFatoraOrderPathChangeOutcome.StateConflict,
                             .OrderPathID = lockedInvoice.OrderPathID,
                             .PreviousStatus = expectedCurrentStatus,
                             .CurrentStatus = previousStatus
@@ -152,7 +152,7 @@ Public NotInheritable Class VelratoFatoraOrderPathService
                     If previousStatus.HasValue AndAlso previousStatus.Value = targetStatus Then
                         transaction.Commit()
                         Return New VelratoFatoraOrderPathChangeResult With {
-                            .Outcome = VelratoFatoraOrderPathChangeOutcome.NoChange,
+                            .Outcome = SilaFatoraOrderPathChangeOutcome.NoChange,
                             .OrderPathID = orderPathId,
                             .PreviousStatus = previousStatus,
                             .CurrentStatus = previousStatus
@@ -174,7 +174,7 @@ Public NotInheritable Class VelratoFatoraOrderPathService
 
                     transaction.Commit()
                     Return New VelratoFatoraOrderPathChangeResult With {
-                        .Outcome = VelratoFatoraOrderPathChangeOutcome.Changed,
+                        .Outcome = SilaFatoraOrderPathChangeOutcome.Changed,
                         .OrderPathID = orderPathId,
                         .PreviousStatus = previousStatus,
                         .CurrentStatus = targetStatus
@@ -205,12 +205,12 @@ Public NotInheritable Class VelratoFatoraOrderPathService
 
                     Dim source = LockInvoice(connection, transaction, sourceDocumentType, sourceFatoraId)
                     If source Is Nothing Then
-                        Return FinishLink(transaction, VelratoFatoraOrderPathLinkOutcome.SourceNotFound)
+                        Return FinishLink(transaction, SilaFatoraOrderPathLinkOutcome.SourceNotFound)
                     End If
 
                     Dim target = LockInvoice(connection, transaction, targetDocumentType, targetFatoraId)
                     If target Is Nothing Then
-                        Return FinishLink(transaction, VelratoFatoraOrderPathLinkOutcome.TargetNotFound)
+                        Return FinishLink(transaction, SilaFatoraOrderPathLinkOutcome.TargetNotFound)
                     End If
 
                     ' A source without a path gets an empty one, so both invoices can share it. If
@@ -226,17 +226,17 @@ Public NotInheritable Class VelratoFatoraOrderPathService
                         If target.OrderPathID.Value = source.OrderPathID.Value Then
                             transaction.Commit()
                             Return New VelratoFatoraOrderPathLinkResult With {
-                                .Outcome = VelratoFatoraOrderPathLinkOutcome.NoChange,
+                                .Outcome = SilaFatoraOrderPathLinkOutcome.NoChange,
                                 .OrderPathID = source.OrderPathID
                             }
                         End If
-                        Return FinishLink(transaction, VelratoFatoraOrderPathLinkOutcome.TargetAlreadyLinked)
+                        Return FinishLink(transaction, SilaFatoraOrderPathLinkOutcome.TargetAlreadyLinked)
                     End If
 
                     LinkInvoice(connection, transaction, targetDocumentType, targetFatoraId, source.OrderPathID.Value)
                     transaction.Commit()
                     Return New VelratoFatoraOrderPathLinkResult With {
-                        .Outcome = VelratoFatoraOrderPathLinkOutcome.Linked,
+                        .Outcome = SilaFatoraOrderPathLinkOutcome.Linked,
                         .OrderPathID = source.OrderPathID
                     }
                 Catch
@@ -250,14 +250,14 @@ Public NotInheritable Class VelratoFatoraOrderPathService
         End Using
     End Function
 
-    Private Shared Function IsValidStatus(status As VelratoFatoraOrderPathStatus) As Boolean
+    Private Shared Function IsValidStatus(status As SilaFatoraOrderPathStatus) As Boolean
         Dim value As Integer = CInt(status)
         ' Valid statuses are 1 to 4, the same values that GetStatusCaption names. They are stored
         ' as tinyint.
         Return value >= 1 AndAlso value <= 4
     End Function
 
-    Private Shared Function NullableStatusesEqual(first As VelratoFatoraOrderPathStatus?, second As VelratoFatoraOrderPathStatus?) As Boolean
+    Private Shared Function NullableStatusesEqual(first As SilaFatoraOrderPathStatus?, second As SilaFatoraOrderPathStatus?) As Boolean
         If first.HasValue <> second.HasValue Then Return False
         Return Not first.HasValue OrElse first.Value = second.Value
     End Function
@@ -326,7 +326,7 @@ Public NotInheritable Class VelratoFatoraOrderPathService
         End Using
     End Sub
 
-    Private Shared Function LockCurrentStatus(connection As SqlConnection, transaction As SqlTransaction, orderPathId As Long) As VelratoFatoraOrderPathStatus?
+    Private Shared Function LockCurrentStatus(connection As SqlConnection, transaction As SqlTransaction, orderPathId As Long) As SilaFatoraOrderPathStatus?
         Using command As New SqlCommand("SELECT CurrentStatus FROM dbo.TblFatoraOrderPath WITH(UPDLOCK,HOLDLOCK) WHERE OrderPathID=@OrderPathID;", connection, transaction)
             command.Parameters.Add("@OrderPathID", SqlDbType.BigInt).Value = orderPathId
             Dim value = command.ExecuteScalar()
@@ -336,7 +336,7 @@ Public NotInheritable Class VelratoFatoraOrderPathService
                 Throw New DBConcurrencyException("The linked order path no longer exists.")
             End If
             If Convert.IsDBNull(value) Then Return Nothing
-            Return CType(Convert.ToByte(value, CultureInfo.InvariantCulture), VelratoFatoraOrderPathStatus)
+            Return CType(Convert.ToByte(value, CultureInfo.InvariantCulture), SilaFatoraOrderPathStatus)
         End Using
     End Function
 
@@ -346,7 +346,7 @@ Public NotInheritable Class VelratoFatoraOrderPathService
         End Using
     End Function
 
-    Private Shared Sub InsertHistory(connection As SqlConnection, transaction As SqlTransaction, orderPathId As Long, previousStatus As VelratoFatoraOrderPathStatus?, newStatus As VelratoFatoraOrderPathStatus, changedAt As Date, actor As ActorSnapshot)
+    Private Shared Sub InsertHistory(connection As SqlConnection, transaction As SqlTransaction, orderPathId As Long, previousStatus As SilaFatoraOrderPathStatus?, newStatus As SilaFatoraOrderPathStatus, changedAt As Date, actor As ActorSnapshot)
         Using command As New SqlCommand("INSERT dbo.TblFatoraOrderPathHistory(OrderPathID,PreviousStatus,NewStatus,ChangedAt,ChangedByUserNo,ChangedByUserName) VALUES(@OrderPathID,@PreviousStatus,@NewStatus,@ChangedAt,@UserNo,@UserName);", connection, transaction)
             command.Parameters.Add("@OrderPathID", SqlDbType.BigInt).Value = orderPathId
             ' CObj gives both branches of If the type Object, so that DBNull.Value can be the
@@ -360,7 +360,7 @@ Public NotInheritable Class VelratoFatoraOrderPathService
         End Using
     End Sub
 
-    Private Shared Sub UpdatePath(connection As SqlConnection, transaction As SqlTransaction, orderPathId As Long, newStatus As VelratoFatoraOrderPathStatus, changedAt As Date, actor As ActorSnapshot)
+    Private Shared Sub UpdatePath(connection As SqlConnection, transaction As SqlTransaction, orderPathId As Long, newStatus As SilaFatoraOrderPathStatus, changedAt As Date, actor As ActorSnapshot)
         Using command As New SqlCommand("UPDATE dbo.TblFatoraOrderPath SET CurrentStatus=@NewStatus,LastChangedAt=@ChangedAt,LastChangedByUserNo=@UserNo,LastChangedByUserName=@UserName WHERE OrderPathID=@OrderPathID;", connection, transaction)
             command.Parameters.Add("@OrderPathID", SqlDbType.BigInt).Value = orderPathId
             command.Parameters.Add("@NewStatus", SqlDbType.TinyInt).Value = CByte(newStatus)
@@ -406,12 +406,12 @@ Public NotInheritable Class VelratoFatoraOrderPathService
         End Using
     End Sub
 
-    Private Shared Function FinishChange(transaction As SqlTransaction, outcome As VelratoFatoraOrderPathChangeOutcome) As VelratoFatoraOrderPathChangeResult
+    Private Shared Function FinishChange(transaction As SqlTransaction, outcome As SilaFatoraOrderPathChangeOutcome) As VelratoFatoraOrderPathChangeResult
         transaction.Rollback()
         Return New VelratoFatoraOrderPathChangeResult With {.Outcome = outcome}
     End Function
 
-    Private Shared Function FinishLink(transaction As SqlTransaction, outcome As VelratoFatoraOrderPathLinkOutcome) As VelratoFatoraOrderPathLinkResult
+    Private Shared Function FinishLink(transaction As SqlTransaction, outcome As SilaFatoraOrderPathLinkOutcome) As VelratoFatoraOrderPathLinkResult
         transaction.Rollback()
         Return New VelratoFatoraOrderPathLinkResult With {.Outcome = outcome}
     End Function
@@ -421,9 +421,9 @@ Public NotInheritable Class VelratoFatoraOrderPathService
         Return Convert.ToInt64(reader.GetValue(ordinal), CultureInfo.InvariantCulture)
     End Function
 
-    Private Shared Function ReadNullableStatus(reader As SqlDataReader, ordinal As Integer) As VelratoFatoraOrderPathStatus?
+    Private Shared Function ReadNullableStatus(reader As SqlDataReader, ordinal As Integer) As SilaFatoraOrderPathStatus?
         If reader.IsDBNull(ordinal) Then Return Nothing
-        Return CType(Convert.ToByte(reader.GetValue(ordinal), CultureInfo.InvariantCulture), VelratoFatoraOrderPathStatus)
+        Return CType(Convert.ToByte(reader.GetValue(ordinal), CultureInfo.InvariantCulture), SilaFatoraOrderPathStatus)
     End Function
 
     Private Shared Function ReadNullableDateTime(reader As SqlDataReader, ordinal As Integer) As Date?

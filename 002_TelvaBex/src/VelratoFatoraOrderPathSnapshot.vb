@@ -25,7 +25,7 @@ Public NotInheritable Class VelratoFatoraOrderPathSnapshot
     ''' <summary>
     ''' الحالة التشغيلية الحالية لمسار الطلب.
     ''' </summary>
-    Public Property CurrentStatus As VelratoFatoraOrderPathStatus?
+    Public Property CurrentStatus As SilaFatoraOrderPathStatus?
 
     ''' <summary>
     ''' آخر وقت تغيير مسجل للمسار.

@@ -5,7 +5,7 @@ Friend NotInheritable Class VelratoFinalAccountsLegacyProjection
 
     #Region "Core"
 
-    Private Shared Function Value(rows As Dictionary(Of VelratoFinalAccountsRead, DataTable), kind As VelratoFinalAccountsRead, field As String) As String
+    Private Shared Function Value(rows As Dictionary(Of SilaFinalAccountsRead, DataTable), kind As SilaFinalAccountsRead, field As String) As String
         Dim table As DataTable = Nothing
         ' Reads only the first row. A missing table, an empty table, an absent column or a
         ' null cell all yield "", so callers can pass the result straight to ToDec.
@@ -45,7 +45,7 @@ Friend NotInheritable Class VelratoFinalAccountsLegacyProjection
         End Select
     End Sub
 
-    Friend Shared Function Build(scope As VelratoFinalAccountsScope, rows As Dictionary(Of VelratoFinalAccountsRead, DataTable), _OBJ As VelratoDataAccess) As VelratoFinalAccountsResult
+    Friend Shared Function Build(scope As SilaFinalAccountsScope, rows As Dictionary(Of SilaFinalAccountsRead, DataTable), _OBJ As VelratoDataAccess) As SilaFinalAccountsResult
         Dim Ds As New DataSet
         Dim accountSettings As DataRow = scope.AccountSettings
         Dim ChartType = scope.ChartType
@@ -56,21 +56,21 @@ Friend NotInheritable Class VelratoFinalAccountsLegacyProjection
         Dim endGoodInv As Object = _OBJ.ToDec(0, "n3")
         Dim openGoodInv As Object = _OBJ.ToDec(0, "n3")
         If includeInventory Then
-            endGoodInv = _OBJ.ToDec(Value(rows, VelratoFinalAccountsRead.ClosingInventory, "Almakhzon"), "n3")
+            endGoodInv = _OBJ.ToDec(Value(rows, SilaFinalAccountsRead.ClosingInventory, "Almakhzon"), "n3")
             Dim openingField = If(includeTradingFilter, "Almakhzon", "ItemMelsavel")
-            openGoodInv = _OBJ.ToDec(Value(rows, VelratoFinalAccountsRead.OpeningInventory, openingField), "n3")
+            openGoodInv = _OBJ.ToDec(Value(rows, SilaFinalAccountsRead.OpeningInventory, openingField), "n3")
             ' Booked opening inventory takes precedence. The document-based figure is used
             ' only when the booked value is zero.
-            If rows.ContainsKey(VelratoFinalAccountsRead.OpeningInventoryBooked) Then
-                Dim openingBooked = _OBJ.ToDec(Value(rows, VelratoFinalAccountsRead.OpeningInventoryBooked, "Almakhzon"), "n3")
-                Dim openingDocs = _OBJ.ToDec(Value(rows, VelratoFinalAccountsRead.OpeningInventoryDocs, "Almakhzon"), "n3")
+            If rows.ContainsKey(SilaFinalAccountsRead.OpeningInventoryBooked) Then
+                Dim openingBooked = _OBJ.ToDec(Value(rows, SilaFinalAccountsRead.OpeningInventoryBooked, "Almakhzon"), "n3")
+                Dim openingDocs = _OBJ.ToDec(Value(rows, SilaFinalAccountsRead.OpeningInventoryDocs, "Almakhzon"), "n3")
                 openGoodInv += If(openingBooked <> 0, openingBooked, openingDocs)
             End If
             ' Last fallback for the filtered case: if every earlier source gave zero, the
             ' opening inventory comes from the journal "ma" value.
-            If includeTradingFilter AndAlso openGoodInv = 0 Then openGoodInv = _OBJ.ToDec(Value(rows, VelratoFinalAccountsRead.OpeningInventoryJournal, "ma"), "n3")
+            If includeTradingFilter AndAlso openGoodInv = 0 Then openGoodInv = _OBJ.ToDec(Value(rows, SilaFinalAccountsRead.OpeningInventoryJournal, "ma"), "n3")
         End If
-        Dim tMotajara As DataTable = rows(VelratoFinalAccountsRead.Trading)
+        Dim tMotajara As DataTable = rows(SilaFinalAccountsRead.Trading)
         ' This appends to the caller's trading table, so the opening inventory is treated like
         ' any account balance in the loop below. A positive value lands on the debit side.
         If Not includeTradingFilter AndAlso ChartType = 1 And includeInventory Then
@@ -79,7 +79,7 @@ Friend NotInheritable Class VelratoFinalAccountsLegacyProjection
 
         If includeTradingFilter Then
             If includeInventory Then
-                Dim openingInventoryName = Value(rows, VelratoFinalAccountsRead.OpeningInventoryName, "TreeName")
+                Dim openingInventoryName = Value(rows, SilaFinalAccountsRead.OpeningInventoryName, "TreeName")
                 If openingInventoryName = "" Then openingInventoryName = "مخزون أول المدة"
                 tMotajara.Rows.Add(accountSettings("TreeID_MakhzonFirst"), openingInventoryName, _OBJ.ToDec(openGoodInv, "n3"))
             End If
@@ -131,7 +131,7 @@ Friend NotInheritable Class VelratoFinalAccountsLegacyProjection
         TotalMa += motagmalDakhl
         Ds.Tables.Add(dtMotajara)
 
-        Dim tarbah As DataTable = rows(VelratoFinalAccountsRead.ProfitAndLoss)
+        Dim tarbah As DataTable = rows(SilaFinalAccountsRead.ProfitAndLoss)
         Dim dtArbah As New DataTable("ArbahDt")
         dtArbah.Columns.Add("ArbahTreeID", GetType(String))
         dtArbah.Columns.Add("ArbahMa", GetType(String))
@@ -182,7 +182,7 @@ Friend NotInheritable Class VelratoFinalAccountsLegacyProjection
         End If
         Ds.Tables.Add(dtArbah)
 
-        Dim tMezania As DataTable = rows(VelratoFinalAccountsRead.BalanceSheet)
+        Dim tMezania As DataTable = rows(SilaFinalAccountsRead.BalanceSheet)
         Dim dtMezania As New DataTable("MezaniaDt")
         dtMezania.Columns.Add("MezaniaTreeID", GetType(String))
         dtMezania.Columns.Add("MezaniaMa", GetType(String))
@@ -218,7 +218,7 @@ Friend NotInheritable Class VelratoFinalAccountsLegacyProjection
         Dim stashgeel As Object
         Dim tashgeelTahtAltashgel As Object
         If scope.IncludeOperating Then
-            stashgeel = _OBJ.ToDec(Value(rows, VelratoFinalAccountsRead.OperatingBalance, "TreeMelsavel"), Nothing)
+            stashgeel = _OBJ.ToDec(Value(rows, SilaFinalAccountsRead.OperatingBalance, "TreeMelsavel"), Nothing)
 
             tashgeelTahtAltashgel = _OBJ.ToDec(stashgeel, "n3")
             AddFinalNumberRow(dtMezania, "Mezania", {accountSettings("TreeID_TahtAltashgelCost"), tashgeelTahtAltashgel, "إنتاج تحت التشغيل أخر المدة", "", ""}, stashgeel, DBNull.Value)
@@ -244,9 +244,9 @@ Friend NotInheritable Class VelratoFinalAccountsLegacyProjection
         Ds.Tables.Add(dtMezania)
 
         If scope.IncludeOperating Then
-            Dim tashgeelMovementTable As DataTable = rows(VelratoFinalAccountsRead.OperatingMovement)
+            Dim tashgeelMovementTable As DataTable = rows(SilaFinalAccountsRead.OperatingMovement)
 
-            Dim costOpeningProductStart As Double = _OBJ.ToDec(Value(rows, VelratoFinalAccountsRead.OperatingOpening, "TreeMelsavel"), Nothing)
+            Dim costOpeningProductStart As Double = _OBJ.ToDec(Value(rows, SilaFinalAccountsRead.OperatingOpening, "TreeMelsavel"), Nothing)
 
             Dim dtTashgeel As New DataTable("TashgeelDt")
             dtTashgeel.Columns.Add("TashgeelTreeID", GetType(String))
@@ -260,7 +260,7 @@ Friend NotInheritable Class VelratoFinalAccountsLegacyProjection
             ' non-zero. Its empty name is replaced by the type-3 label in the loop.
             If costOpeningProductStart <> 0 Then tashgeelMovementTable.Rows.Add({accountSettings("TreeID_TahtAltashgelCost"), "", 3, costOpeningProductStart})
 
-            Dim costCurrentProductOperate = _OBJ.ToDec(Value(rows, VelratoFinalAccountsRead.OperatingCurrent, "TreeMelsavel"), Nothing)
+            Dim costCurrentProductOperate = _OBJ.ToDec(Value(rows, SilaFinalAccountsRead.OperatingCurrent, "TreeMelsavel"), Nothing)
 
             ' Closing work in progress is negated so the loop puts it on the credit side. Type
             ' -1 matches no label below, so the given name is kept.
@@ -332,10 +332,10 @@ Friend NotInheritable Class VelratoFinalAccountsLegacyProjection
 
         Ds.Tables.Add(dtAldakhl)
 
-        Dim balanceAccounts = New VelratoFinalAccountsBalanceAccounts(rows(VelratoFinalAccountsRead.BalanceAccounts))
+        Dim balanceAccounts = New VelratoFinalAccountsBalanceAccounts(rows(SilaFinalAccountsRead.BalanceAccounts))
         ' The catalog is copied so the result does not share the source DataTable.
-        Return New VelratoFinalAccountsResult(
-            Ds, rows(VelratoFinalAccountsRead.AccountCatalog).Copy(), inv, sumArbahCurrent, balanceAccounts, scope.HasTradingFilter)
+        Return New SilaFinalAccountsResult(
+            Ds, rows(SilaFinalAccountsRead.AccountCatalog).Copy(), inv, sumArbahCurrent, balanceAccounts, scope.HasTradingFilter)
     End Function
 
     #End Region

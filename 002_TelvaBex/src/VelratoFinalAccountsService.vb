@@ -6,14 +6,14 @@ Friend NotInheritable Class VelratoFinalAccountsService
     Private Sub New()
     End Sub
 
-    Friend Shared Function Load(scope As VelratoFinalAccountsScope) As VelratoFinalAccountsResult
+    Friend Shared Function Load(scope As SilaFinalAccountsScope) As SilaFinalAccountsResult
         Return LoadWithMeasurement(scope, Nothing)
     End Function
 
     ''' <summary>
     ''' `measureRoundTrips` may be Nothing, as Load passes.
     ''' </summary>
-    Friend Shared Function LoadWithMeasurement(scope As VelratoFinalAccountsScope, measureRoundTrips As Action(Of Long)) As VelratoFinalAccountsResult
+    Friend Shared Function LoadWithMeasurement(scope As SilaFinalAccountsScope, measureRoundTrips As Action(Of Long)) As SilaFinalAccountsResult
         ' A null scope fails before any query is built.
         If scope Is Nothing Then
             Throw New ArgumentNullException(NameOf(scope))
@@ -31,7 +31,7 @@ Friend NotInheritable Class VelratoFinalAccountsService
             ' `queries` must stay the same as the order the batch returns tables. Kinds are added
             ' only under some conditions, so indexes shift between calls. Dictionary.Add throws on
             ' a repeated key, so each kind may be added at most once per call.
-            Dim tables As New Dictionary(Of VelratoFinalAccountsRead, DataTable)()
+            Dim tables As New Dictionary(Of SilaFinalAccountsRead, DataTable)()
             For Index As Integer = 0 To queries.Count - 1
                 tables.Add(queries(Index).Key, ds.Tables(Index))
             Next
@@ -41,13 +41,13 @@ Friend NotInheritable Class VelratoFinalAccountsService
         End Using
     End Function
 
-    Private Shared Function BuildQueries(scope As VelratoFinalAccountsScope, _OBJ As VelratoDataAccess) As List(Of KeyValuePair(Of VelratoFinalAccountsRead, String))
-        Dim queries As New List(Of KeyValuePair(Of VelratoFinalAccountsRead, String))()
+    Private Shared Function BuildQueries(scope As SilaFinalAccountsScope, _OBJ As VelratoDataAccess) As List(Of KeyValuePair(Of SilaFinalAccountsRead, String))
+        Dim queries As New List(Of KeyValuePair(Of SilaFinalAccountsRead, String))()
         ' The order of calls to AddQuery sets the result-set order read back in
         ' LoadWithMeasurement.
-        Dim AddQuery As Action(Of VelratoFinalAccountsRead, String) =
+        Dim AddQuery As Action(Of SilaFinalAccountsRead, String) =
             Sub(kind, sql)
-                queries.Add(New KeyValuePair(Of VelratoFinalAccountsRead, String)(kind, sql))
+                queries.Add(New KeyValuePair(Of SilaFinalAccountsRead, String)(kind, sql))
             End Sub
 
         Dim FromDate = scope.FromDateValue
@@ -104,11 +104,11 @@ Friend NotInheritable Class VelratoFinalAccountsService
                 ' out at a cost of 2.5 gives 15. Items with ItemType 1 and the listed sheet
                 ' document types are not counted.
                 Dim Query_ClosingInventory As String = "SELECT SUM((ISNULL(a.KmiaShra,0)-ISNULL(a.KmiaPay,0))*ISNULL(i.ItemCost,0)) AS Almakhzon FROM TblFatoraHaraka a JOIN TblFatora b ON (a.FatoraID=b.FatoraID AND a.DocumentType=b.DocumentType) JOIN TblSheet s ON a.DocumentType=s.SheetID JOIN TblItem i ON a.ItemID=i.ItemID WHERE ISNULL(i.Del,0)<>1 AND ISNULL(i.ItemType,0)<>1 " & WhereClause & EndDate_OpeningWhereClause & " AND s.DocumentType<>5 AND s.DocumentType<>17 AND s.DocumentType<>13 AND s.DocumentType<>18 AND ISNULL(s.StopFatoraHaraka,0)<>1 AND ISNULL(b.DocumentWait,0)<>1 AND ISNULL(b.Del,0)<>1 "
-                AddQuery(VelratoFinalAccountsRead.ClosingInventory, Query_ClosingInventory)
+                AddQuery(SilaFinalAccountsRead.ClosingInventory, Query_ClosingInventory)
 
                 If DatFilter Then
                     Dim Query_OpeningInventory As String = "SELECT SUM((ISNULL(a.KmiaShra,0)-ISNULL(a.KmiaPay,0))*ISNULL(i.ItemCost,0)) AS Almakhzon FROM TblFatoraHaraka a JOIN TblFatora b ON (a.FatoraID=b.FatoraID AND a.DocumentType=b.DocumentType) JOIN TblSheet s ON a.DocumentType=s.SheetID JOIN TblItem i ON a.ItemID=i.ItemID WHERE ISNULL(i.Del,0)<>1 AND ISNULL(i.ItemType,0)<>1 " & WhereClause & StartDate_OpeningWhereClause & " AND s.DocumentType<>5 AND s.DocumentType<>17 AND s.DocumentType<>13 AND s.DocumentType<>18 AND ISNULL(s.StopFatoraHaraka,0)<>1 AND ISNULL(b.DocumentWait,0)<>1 AND ISNULL(b.Del,0)<>1 "
-                    AddQuery(VelratoFinalAccountsRead.OpeningInventory, Query_OpeningInventory)
+                    AddQuery(SilaFinalAccountsRead.OpeningInventory, Query_OpeningInventory)
                     Dim westafada_westCostCenter_D As String = ""
                     If westafadaMen_CostCenter = True Then
                         westafada_westCostCenter_D = " AND a.TreeCostID=" & _OBJ.ToDec(TreeCostID)
@@ -118,15 +118,15 @@ Friend NotInheritable Class VelratoFinalAccountsService
 
                     ' BETWEEN includes both ends of the period. This reads journal movement on the
                     ' opening-inventory account within the period and leaves out closing entries.
-                    AddQuery(VelratoFinalAccountsRead.OpeningInventoryBooked, "SELECT SUM(ISNULL(a.ma,0)-ISNULL(a.da,0)) AS Almakhzon FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID WHERE a.TreeID=" & _OBJ.ToDec(MyRow("TreeID_MakhzonFirst")) & " AND b.DocumentDate BETWEEN '" & DateBegin_AsState & "' AND '" & DateEnd_AsState & "'" & " AND ISNULL(b.IsQaidLast,0)<>1 AND ISNULL(a.DocumentWait,0)<>1 AND ISNULL(a.Del,0)<>1" & " AND ISNULL(b.DocumentWait,0)<>1 AND ISNULL(b.Del,0)<>1 " & westafada_westCostCenter_D)
+                    AddQuery(SilaFinalAccountsRead.OpeningInventoryBooked, "SELECT SUM(ISNULL(a.ma,0)-ISNULL(a.da,0)) AS Almakhzon FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID WHERE a.TreeID=" & _OBJ.ToDec(MyRow("TreeID_MakhzonFirst")) & " AND b.DocumentDate BETWEEN '" & DateBegin_AsState & "' AND '" & DateEnd_AsState & "'" & " AND ISNULL(b.IsQaidLast,0)<>1 AND ISNULL(a.DocumentWait,0)<>1 AND ISNULL(a.Del,0)<>1" & " AND ISNULL(b.DocumentWait,0)<>1 AND ISNULL(b.Del,0)<>1 " & westafada_westCostCenter_D)
 
                     ' Only sheet document type 6 dated inside the period is counted here.
                     Dim Query_OpeningInventory_Documents As String = "SELECT SUM((ISNULL(a.KmiaShra,0)-ISNULL(a.KmiaPay,0))*ISNULL(i.ItemCost,0)) AS Almakhzon FROM TblFatoraHaraka a JOIN TblFatora b ON (a.FatoraID=b.FatoraID AND a.DocumentType=b.DocumentType) JOIN TblSheet s ON a.DocumentType=s.SheetID JOIN TblItem i ON a.ItemID=i.ItemID WHERE ISNULL(i.Del,0)<>1 AND ISNULL(i.ItemType,0)<>1 " & WhereClause & " AND s.DocumentType=6 AND b.DocumentDate BETWEEN '" & DateBegin_AsState & "' AND '" & DateEnd_AsState & "' AND ISNULL(s.StopFatoraHaraka,0)<>1 AND ISNULL(b.DocumentWait,0)<>1 AND ISNULL(b.Del,0)<>1 "
-                    AddQuery(VelratoFinalAccountsRead.OpeningInventoryDocs, Query_OpeningInventory_Documents)
+                    AddQuery(SilaFinalAccountsRead.OpeningInventoryDocs, Query_OpeningInventory_Documents)
                 ElseIf westafadaMen_CostCenter OrElse westafadaMen_ProjectID OrElse westafadamen_Calandar Then
 
                     Dim Query_OpeningInventory As String = "SELECT SUM((ISNULL(a.KmiaShra,0)-ISNULL(a.KmiaPay,0))*ISNULL(i.ItemCost,0)) AS Almakhzon FROM TblFatoraHaraka a JOIN TblFatora b ON (a.FatoraID=b.FatoraID AND a.DocumentType=b.DocumentType) JOIN TblSheet s ON a.DocumentType=s.SheetID JOIN TblItem i ON a.ItemID=i.ItemID WHERE ISNULL(i.Del,0)<>1 AND ISNULL(i.ItemType,0)<>1 " & WhereClause & " AND s.DocumentType=6 AND ISNULL(s.StopFatoraHaraka,0)<>1 AND ISNULL(b.DocumentWait,0)<>1 AND ISNULL(b.Del,0)<>1 "
-                    AddQuery(VelratoFinalAccountsRead.OpeningInventory, Query_OpeningInventory)
+                    AddQuery(SilaFinalAccountsRead.OpeningInventory, Query_OpeningInventory)
                 End If
                 Dim westafada_westCostCenter_D_qaid As String = ""
                 If westafadaMen_CostCenter = True Then
@@ -138,14 +138,14 @@ Friend NotInheritable Class VelratoFinalAccountsService
                 ' This journal-based opening is read from IsQaidFirst entries and is added
                 ' whenever the trading filter is on, whether or not there is a date filter.
                 Dim query_Opening_InventoryQaid As String = "SELECT SUM(ISNULL(a.ma,0)-ISNULL(a.da,0)) AS ma FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID WHERE a.TreeID=" & MyRow("TreeID_MakhzonFirst") & " AND ISNULL(b.IsQaidFirst,0)=1" & " AND ISNULL(b.IsQaidLast,0)<>1" & westafada_westCostCenter_D_qaid & " AND ISNULL(a.DocumentWait,0)<>1 AND ISNULL(a.Del,0)<>1" & " AND ISNULL(b.DocumentWait,0)<>1 AND ISNULL(b.Del,0)<>1 "
-                AddQuery(VelratoFinalAccountsRead.OpeningInventoryJournal, query_Opening_InventoryQaid)
+                AddQuery(SilaFinalAccountsRead.OpeningInventoryJournal, query_Opening_InventoryQaid)
 
             Else
 
                 If ChartType = 1 Then
 
                     Dim Query_OpeningInventory As String = "SELECT (SUM(a.KmiaShra*ItemCost)-SUM(a.KmiaPay*ItemCost)) AS ItemMelsavel FROM TblFatoraHaraka a JOIN TblFatora b ON (a.FatoraID=b.FatoraID AND a.DocumentType=b.DocumentType) JOIN TblSheet s ON a.DocumentType=s.SheetID WHERE s.DocumentType=6  " & " AND  b.DocumentWait<>1 AND b.Del<>1 " & WhereClause
-                    AddQuery(VelratoFinalAccountsRead.OpeningInventory, Query_OpeningInventory)
+                    AddQuery(SilaFinalAccountsRead.OpeningInventory, Query_OpeningInventory)
 
                 End If
 
@@ -153,7 +153,7 @@ Friend NotInheritable Class VelratoFinalAccountsService
                 ' dimension filter. FORMAT 'n3' returns text with three decimals and group
                 ' separators: 1234.5 becomes "1,234.500".
                 Dim query_ClosingInventory_ As String = "SELECT FORMAT(SUM(ItemMelsavel*ItemCost),'n3') AS Almakhzon FROM TblItem"
-                AddQuery(VelratoFinalAccountsRead.ClosingInventory, query_ClosingInventory_)
+                AddQuery(SilaFinalAccountsRead.ClosingInventory, query_ClosingInventory_)
 
             End If
 
@@ -192,20 +192,20 @@ Friend NotInheritable Class VelratoFinalAccountsService
 
             ' Without the trading filter, the balance subquery has no date or dimension
             ' restriction.
-            AddQuery(VelratoFinalAccountsRead.Trading, "SELECT TreeID, TreeName, (SELECT TOP(1) FORMAT(SUM(ma-da), 'n3') AS TreeMelsavel FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID WHERE TreeID=c.TreeID" &
+            AddQuery(SilaFinalAccountsRead.Trading, "SELECT TreeID, TreeName, (SELECT TOP(1) FORMAT(SUM(ma-da), 'n3') AS TreeMelsavel FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID WHERE TreeID=c.TreeID" &
                                           " AND a.DocumentWait<>1 AND a.Del<>1 AND ISNULL(b.IsQaidLast,0)<>1 ) AS TreeMelsavel" &
                                           " FROM ViewTree c" &
                                           " WHERE " & Query_Trading & " " & TreeID_4_Or & "  AND TreeMelsavel<>0 ")
         Else
 
-            AddQuery(VelratoFinalAccountsRead.Trading, "SELECT TreeID, TreeName, (SELECT TOP(1) FORMAT(SUM(ma-da), 'n3') AS TreeMelsavel FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID WHERE TreeID=c.TreeID" &
+            AddQuery(SilaFinalAccountsRead.Trading, "SELECT TreeID, TreeName, (SELECT TOP(1) FORMAT(SUM(ma-da), 'n3') AS TreeMelsavel FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID WHERE TreeID=c.TreeID" &
                                           " AND a.DocumentWait<>1 AND a.Del<>1 AND ISNULL(b.IsQaidLast,0)<>1 " & WhereClause_For_Trading & ") AS TreeMelsavel" &
                                           " FROM ViewTree c" &
                                           " WHERE " & Query_Trading & " " & TreeID_4_Or & "  ")
             If DocumentType_Makhzon = True Then
                 ' The account label for opening inventory is read only when the trading filter is
                 ' on and inventory mode is 0.
-                AddQuery(VelratoFinalAccountsRead.OpeningInventoryName, "SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=" & MyRow("TreeID_MakhzonFirst"))
+                AddQuery(SilaFinalAccountsRead.OpeningInventoryName, "SELECT TreeNum + '-' + TreeName FROM TblTree WHERE TreeID=" & MyRow("TreeID_MakhzonFirst"))
             End If
         End If
 
@@ -218,7 +218,7 @@ Friend NotInheritable Class VelratoFinalAccountsService
         End If
 
         ' Profit and loss is always read, using the same period and dimension clause as trading.
-        AddQuery(VelratoFinalAccountsRead.ProfitAndLoss, "SELECT TreeID, TreeName, (SELECT TOP(1) FORMAT(SUM(ma-da), 'n3') AS TreeMelsavel FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID WHERE TreeID=c.TreeID" &
+        AddQuery(SilaFinalAccountsRead.ProfitAndLoss, "SELECT TreeID, TreeName, (SELECT TOP(1) FORMAT(SUM(ma-da), 'n3') AS TreeMelsavel FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID WHERE TreeID=c.TreeID" &
                                           " AND a.DocumentWait<>1 AND a.Del<>1 AND ISNULL(b.IsQaidLast,0)<>1 " & WhereClause_For_Trading & ") AS TreeMelsavel" &
                                           " FROM TblTree c" &
                                           " WHERE " & Query_ProfitAndLoss & "  ")
@@ -252,7 +252,7 @@ Friend NotInheritable Class VelratoFinalAccountsService
 
         ' Accounts are grouped under their level-3 ancestor. An account without one falls back to
         ' itself through ISNULL.
-        AddQuery(VelratoFinalAccountsRead.BalanceSheet, "SELECT  g.TreeID_3, g.TreeName_3, (SELECT FORMAT(SUM(ma-da), 'n3') FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID WHERE TreeID in (SELECT TreeID from ViewTree where ISNULL(TreeID_3,TreeID)=g.TreeID_3)" &
+        AddQuery(SilaFinalAccountsRead.BalanceSheet, "SELECT  g.TreeID_3, g.TreeName_3, (SELECT FORMAT(SUM(ma-da), 'n3') FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID WHERE TreeID in (SELECT TreeID from ViewTree where ISNULL(TreeID_3,TreeID)=g.TreeID_3)" &
                                          " AND a.DocumentWait<>1 AND a.Del<>1 " & IsQaidFirst & WhereClause_For_BalancesAccount & ") As TreeMelsavel" &
                                          " FROM (SELECT ISNULL(c.TreeID_3,c.TreeID) AS TreeID_3, ISNULL(c.TreeName_3,c.TreeName) AS TreeName_3" &
                                          " FROM ViewTree c" &
@@ -262,7 +262,7 @@ Friend NotInheritable Class VelratoFinalAccountsService
         ' Unlike the FORMAT-ed totals, amounts here stay numeric as decimal(28,4). They are given
         ' per account and ordered by group and then account. DISTINCT keeps the join from
         ' repeating journal lines.
-        AddQuery(VelratoFinalAccountsRead.BalanceAccounts, "SELECT v.TreeID_3 AS GroupId, v.TreeID AS AccountId, " &
+        AddQuery(SilaFinalAccountsRead.BalanceAccounts, "SELECT v.TreeID_3 AS GroupId, v.TreeID AS AccountId, " &
                                          "SUM(CONVERT(decimal(28,4),a.ma)-CONVERT(decimal(28,4),a.da)) AS Amount " &
                                          "FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID " &
                                          "JOIN (SELECT DISTINCT ISNULL(TreeID_3,TreeID) AS TreeID_3,TreeID FROM ViewTree) v ON v.TreeID=a.TreeID " &
@@ -271,7 +271,7 @@ Friend NotInheritable Class VelratoFinalAccountsService
 
         ' Work-in-progress queries are built only when IncludeOperating is set.
         If scope.IncludeOperating Then
-            AddQuery(VelratoFinalAccountsRead.OperatingBalance, "SELECT SUM(a.ma-a.da) As TreeMelsavel FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID WHERE ISNULL(b.IsQaidLast,0)<>1 AND ISNULL(a.Del,0)<>1 AND a.TreeID=" & MyRow("TreeID_TahtAltashgelCost") & " AND ISNULL(a.DocumentWait,0)<>1 AND ISNULL(b.Del,0)<>1 AND ISNULL(b.DocumentWait,0)<>1 " & WhereClause_For_BalancesAccount)
+            AddQuery(SilaFinalAccountsRead.OperatingBalance, "SELECT SUM(a.ma-a.da) As TreeMelsavel FROM TblQaid a JOIN TblQaidNo b ON a.QaidID=b.QaidID WHERE ISNULL(b.IsQaidLast,0)<>1 AND ISNULL(a.Del,0)<>1 AND a.TreeID=" & MyRow("TreeID_TahtAltashgelCost") & " AND ISNULL(a.DocumentWait,0)<>1 AND ISNULL(b.Del,0)<>1 AND ISNULL(b.DocumentWait,0)<>1 " & WhereClause_For_BalancesAccount)
 
             ' In the operating queries the aliases are swapped: `a` is TblQaidNo and `b` is
             ' TblQaid. That is why this clause filters on `b.TreeCostID`, `b.ProjectID` and
@@ -289,22 +289,22 @@ Friend NotInheritable Class VelratoFinalAccountsService
                 WhereClause_For_For_OperatingMovement &= " AND a.DocumentDate BETWEEN'" & DateBegin & "' AND '" & DateEnd & "' "
                 ' Opening work in progress is read only when both dates are set, and counts
                 ' entries strictly before the period start.
-                AddQuery(VelratoFinalAccountsRead.OperatingOpening, "SELECT SUM(ma-da) As TreeMelsavel FROM TblQaidNo a JOIN TblQaid b ON a.QaidID=b.QaidID WHERE " & " DocumentDate < '" & DateBegin & "' AND ISNULL(a.IsQaidLast,0)<>1 AND b.Del<>1 " & " AND  b.TreeID=" & MyRow("TreeID_TahtAltashgelCost") & " AND b.DocumentWait<>1  ")
+                AddQuery(SilaFinalAccountsRead.OperatingOpening, "SELECT SUM(ma-da) As TreeMelsavel FROM TblQaidNo a JOIN TblQaid b ON a.QaidID=b.QaidID WHERE " & " DocumentDate < '" & DateBegin & "' AND ISNULL(a.IsQaidLast,0)<>1 AND b.Del<>1 " & " AND  b.TreeID=" & MyRow("TreeID_TahtAltashgelCost") & " AND b.DocumentWait<>1  ")
             End If
 
             ' Rows are grouped by GarmetraAmalHarakaType, and negative types are left out. TreeName is
             ' returned empty.
-            AddQuery(VelratoFinalAccountsRead.OperatingMovement, "SELECT  TreeID=" & MyRow("TreeID_TahtAltashgelCost") & ", TreeName='', GarmetraAmalHarakaType" &
+            AddQuery(SilaFinalAccountsRead.OperatingMovement, "SELECT  TreeID=" & MyRow("TreeID_TahtAltashgelCost") & ", TreeName='', GarmetraAmalHarakaType" &
                                           ", FORMAT(SUM(ma-da), 'n3') AS TreeMelsavel" &
                                           " FROM TblQaidNo a JOIN TblQaid b On (a.QaidID=b.QaidID)" &
                                           "   WHERE ISNULL(a.IsQaidLast,0)<>1 AND b.Del<>1 " & " AND  b.TreeID=" & MyRow("TreeID_TahtAltashgelCost") & " AND b.DocumentWait<>1 AND GarmetraAmalHarakaType>=0  " & WhereClause_For_For_OperatingMovement &
                                           " GROUP BY GarmetraAmalHarakaType")
 
-            AddQuery(VelratoFinalAccountsRead.OperatingCurrent, "SELECT SUM(ma-da) As TreeMelsavel FROM TblQaidNo a JOIN TblQaid b ON a.QaidID=b.QaidID WHERE ISNULL(a.IsQaidLast,0)<>1 AND b.Del<>1 " & " AND  b.TreeID=" & MyRow("TreeID_TahtAltashgelCost") & " AND b.DocumentWait<>1  " & WhereClause_For_For_OperatingMovement)
+            AddQuery(SilaFinalAccountsRead.OperatingCurrent, "SELECT SUM(ma-da) As TreeMelsavel FROM TblQaidNo a JOIN TblQaid b ON a.QaidID=b.QaidID WHERE ISNULL(a.IsQaidLast,0)<>1 AND b.Del<>1 " & " AND  b.TreeID=" & MyRow("TreeID_TahtAltashgelCost") & " AND b.DocumentWait<>1  " & WhereClause_For_For_OperatingMovement)
         End If
 
         ' The full account tree is always read last, with no filter.
-        AddQuery(VelratoFinalAccountsRead.AccountCatalog, "SELECT TreeID, TreeParentID, TreeLevel, TreeNum, TreeName, TreeType, IsMa, IsDa FROM dbo.TblTree")
+        AddQuery(SilaFinalAccountsRead.AccountCatalog, "SELECT TreeID, TreeParentID, TreeLevel, TreeNum, TreeName, TreeType, IsMa, IsDa FROM dbo.TblTree")
         Return queries
     End Function
 End Class

@@ -58,7 +58,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' Uses one connection for both source and mapping data. The reference is built first, with no
     ''' branch scope, and the checks also run unscoped.
     ''' </summary>
-    Public Shared Sub RunAndAppendDiagnostics(ByVal package As VelratoFinancialStatementPackageResult, ByVal request As VelratoFinancialStatementRequest, ByVal connectionString As String)
+    Public Shared Sub RunAndAppendDiagnostics(ByVal package As SilaFinancialStatementPackageResult, ByVal request As SilaFinancialStatementRequest, ByVal connectionString As String)
         RunAndAppendDiagnostics(package, request, connectionString, connectionString, BuildReference(request, connectionString, Nothing), Nothing)
     End Sub
 
@@ -67,7 +67,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' only a Nothing reference is rebuilt from sourceConnection and scope. Any exception becomes a
     ''' single error row. Rows added before the exception stay in the package.
     ''' </summary>
-    Friend Shared Sub RunAndAppendDiagnostics(ByVal package As VelratoFinancialStatementPackageResult, ByVal request As VelratoFinancialStatementRequest, ByVal sourceConnection As String, ByVal mappingConnection As String, ByVal reference As VelratoLegacyFinalAccountsReference, Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing)
+    Friend Shared Sub RunAndAppendDiagnostics(ByVal package As SilaFinancialStatementPackageResult, ByVal request As SilaFinancialStatementRequest, ByVal sourceConnection As String, ByVal mappingConnection As String, ByVal reference As SilaLegacyFinalAccountsReference, Optional ByVal scope As SilaFinancialBranchReadScope = Nothing)
         If package Is Nothing OrElse request Is Nothing Then
             Return
         End If
@@ -122,8 +122,8 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' CurrentError or ComparativeError and that period is left Nothing. A null request sets only
     ''' CurrentError.
     ''' </summary>
-    Friend Shared Function BuildReference(ByVal request As VelratoFinancialStatementRequest, ByVal connectionString As String, Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing) As VelratoLegacyFinalAccountsReference
-        Dim reference = New VelratoLegacyFinalAccountsReference()
+    Friend Shared Function BuildReference(ByVal request As SilaFinancialStatementRequest, ByVal connectionString As String, Optional ByVal scope As SilaFinancialBranchReadScope = Nothing) As SilaLegacyFinalAccountsReference
+        Dim reference = New SilaLegacyFinalAccountsReference()
         If request Is Nothing Then
             reference.CurrentError = "لم يتم تحديد طلب القوائم المالية."
             Return reference
@@ -136,14 +136,14 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
         Return reference
     End Function
 
-    Private Shared Function HasComparative(ByVal request As VelratoFinancialStatementRequest) As Boolean
+    Private Shared Function HasComparative(ByVal request As SilaFinancialStatementRequest) As Boolean
         Return request IsNot Nothing AndAlso
             request.ComparativeFromDate.HasValue AndAlso
             request.ComparativeToDate.HasValue AndAlso
             Not request.IsFirstOperatingPeriod
     End Function
 
-    Private Shared Function TryBuildLegacyPeriodReference(ByVal connectionString As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal scope As VelratoFinancialBranchReadScope, ByRef errorMessage As String) As VelratoLegacyFinalAccountsPeriodReference
+    Private Shared Function TryBuildLegacyPeriodReference(ByVal connectionString As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal scope As SilaFinancialBranchReadScope, ByRef errorMessage As String) As SilaLegacyFinalAccountsPeriodReference
         Try
             Return BuildLegacyPeriodReference(connectionString, fromDate, toDate, scope)
         Catch ex As Exception
@@ -156,7 +156,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' Rebuilds the legacy final-accounts figures for one period. Throws when either settings table
     ''' returns no row; TryBuildLegacyPeriodReference turns that into an error message.
     ''' </summary>
-    Private Shared Function BuildLegacyPeriodReference(ByVal connectionString As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal scope As VelratoFinancialBranchReadScope) As VelratoLegacyFinalAccountsPeriodReference
+    Private Shared Function BuildLegacyPeriodReference(ByVal connectionString As String, ByVal fromDate As Date, ByVal toDate As Date, ByVal scope As SilaFinancialBranchReadScope) As SilaLegacyFinalAccountsPeriodReference
         ' Reads only the first row by IDNumber whose ProgGroupNo is 0 or null.
         Dim progTable As DataTable = ExecuteTable(connectionString, "SELECT TOP(1) ISNULL(TreeType,0) TreeType,ISNULL(TreeJardType,0) TreeJardType,ISNULL(SystemType,0) SystemType FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber")
         If progTable.Rows.Count = 0 Then Throw New InvalidOperationException("إعدادات النظام غير موجودة.")
@@ -221,7 +221,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
 
         ' TrialBalanceDifference is the rounded sum of all active lines up to toDate; 0 means the
         ' journal balances.
-        Return New VelratoLegacyFinalAccountsPeriodReference With {
+        Return New SilaLegacyFinalAccountsPeriodReference With {
             .FromDate = fromDate.Date,
             .ToDate = toDate.Date,
             .TreeJardType = treeJardType,
@@ -239,7 +239,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' any mismatch. When TreeJardType is 0, the periodic inventory info row is added whether or
     ''' not the checks pass.
     ''' </summary>
-    Private Shared Function ValidateReferencePeriod(ByVal package As VelratoFinancialStatementPackageResult, ByVal reference As VelratoLegacyFinalAccountsPeriodReference, ByVal scale As Decimal, ByVal comparative As Boolean) As Boolean
+    Private Shared Function ValidateReferencePeriod(ByVal package As SilaFinancialStatementPackageResult, ByVal reference As SilaLegacyFinalAccountsPeriodReference, ByVal scale As Decimal, ByVal comparative As Boolean) As Boolean
         Dim amountColumn As String = If(comparative, "ComparativeAmount", "CurrentAmount")
         Dim prefix As String = If(comparative, "COMPARATIVE_", "")
         Dim suffix As String = If(comparative, " للفترة المقارنة", "")
@@ -296,7 +296,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' fromDate) and closing calls inclusive (up to toDate). periodEnd is honoured only on
     ''' exclusive calls.
     ''' </summary>
-    Private Shared Function QueryInventoryValue(ByVal connectionString As String, ByVal boundary As Date, ByVal inclusive As Boolean, Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing, Optional ByVal periodEnd As Date? = Nothing) As Decimal
+    Private Shared Function QueryInventoryValue(ByVal connectionString As String, ByVal boundary As Date, ByVal inclusive As Boolean, Optional ByVal scope As SilaFinancialBranchReadScope = Nothing, Optional ByVal periodEnd As Date? = Nothing) As Decimal
         Dim operatorText As String = If(inclusive, "<=", "<")
         Dim dateFilter As String = "f.DocumentDate " & operatorText & " @Boundary"
         Dim parameters As New List(Of SqlParameter) From {New SqlParameter("@Boundary", SqlDbType.Date) With {.Value = boundary.Date}}
@@ -319,7 +319,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' Returns 0 without a query for a non-positive id. Headers flagged IsQaidLast are excluded,
     ''' and both line and header flags are checked here.
     ''' </summary>
-    Private Shared Function QueryFlaggedOpeningStock(ByVal connectionString As String, ByVal openingStockTreeID As Long, ByVal fromDate As Date, ByVal toDate As Date, Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing) As Decimal
+    Private Shared Function QueryFlaggedOpeningStock(ByVal connectionString As String, ByVal openingStockTreeID As Long, ByVal fromDate As Date, ByVal toDate As Date, Optional ByVal scope As SilaFinancialBranchReadScope = Nothing) As Decimal
         If openingStockTreeID <= 0 Then Return 0D
         Dim parameterExtra As List(Of SqlParameter) = Nothing
         Dim branchFilter As String = BuildBranchFilterText(scope, "q.BranchID", "@fsOpenStock", parameterExtra)
@@ -331,7 +331,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
                                New SqlParameter("@ToDate", SqlDbType.Date) With {.Value = toDate.Date}}, parameterExtra)))
     End Function
 
-    Private Shared Function QueryJournalMovementByTreeType(ByVal connectionString As String, ByVal treeType As String, ByVal useViewTree As Boolean, ByVal fromDate As Date, ByVal toDate As Date, Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing) As Decimal
+    Private Shared Function QueryJournalMovementByTreeType(ByVal connectionString As String, ByVal treeType As String, ByVal useViewTree As Boolean, ByVal fromDate As Date, ByVal toDate As Date, Optional ByVal scope As SilaFinancialBranchReadScope = Nothing) As Decimal
         Dim treeObject As String = If(useViewTree, "dbo.ViewTree", "dbo.TblTree")
         Dim parameterExtra As List(Of SqlParameter) = Nothing
         Dim branchFilter As String = BuildBranchFilterText(scope, "q.BranchID", "@fsTreeType", parameterExtra)
@@ -347,7 +347,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' Only direct children of parentTreeID are summed. The parent itself and deeper descendants
     ''' are not included.
     ''' </summary>
-    Private Shared Function QueryJournalMovementByParent(ByVal connectionString As String, ByVal parentTreeID As Long, ByVal fromDate As Date, ByVal toDate As Date, Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing) As Decimal
+    Private Shared Function QueryJournalMovementByParent(ByVal connectionString As String, ByVal parentTreeID As Long, ByVal fromDate As Date, ByVal toDate As Date, Optional ByVal scope As SilaFinancialBranchReadScope = Nothing) As Decimal
         If parentTreeID <= 0 Then Return 0D
         Dim parameterExtra As List(Of SqlParameter) = Nothing
         Dim branchFilter As String = BuildBranchFilterText(scope, "q.BranchID", "@fsParent", parameterExtra)
@@ -363,7 +363,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' The id list holds only positive Long values, distinct and sorted. When it is empty the
     ''' method returns 0 without a query, so no empty IN () is ever sent.
     ''' </summary>
-    Private Shared Function QueryJournalMovementByIDs(ByVal connectionString As String, ByVal treeIDs As IEnumerable(Of Long), ByVal fromDate As Date, ByVal toDate As Date, Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing) As Decimal
+    Private Shared Function QueryJournalMovementByIDs(ByVal connectionString As String, ByVal treeIDs As IEnumerable(Of Long), ByVal fromDate As Date, ByVal toDate As Date, Optional ByVal scope As SilaFinancialBranchReadScope = Nothing) As Decimal
         Dim ids As String = NumericList(treeIDs)
         If ids = "" Then Return 0D
         Dim parameterExtra As List(Of SqlParameter) = Nothing
@@ -381,7 +381,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' value, as liabilities and equity. A zero or null group is ignored. Example: groups +500,
     ''' -300 and 0 give assets 500 and liabilities/equity 300.
     ''' </summary>
-    Private Shared Function QueryLegacyBalanceSides(ByVal connectionString As String, ByVal toDate As Date, ByVal treeJardType As Integer, ByVal inventoryFirstTreeID As Long, Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing) As Tuple(Of Decimal, Decimal)
+    Private Shared Function QueryLegacyBalanceSides(ByVal connectionString As String, ByVal toDate As Date, ByVal treeJardType As Integer, ByVal inventoryFirstTreeID As Long, Optional ByVal scope As SilaFinancialBranchReadScope = Nothing) As Tuple(Of Decimal, Decimal)
         Dim inventoryCondition As String = ""
         ' This excludes the whole TreeID_3 group whose id equals the parent of the inventory
         ' account, not just that one account.
@@ -412,7 +412,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
         Return Tuple.Create(RoundMoney(assets), RoundMoney(liabilitiesEquity))
     End Function
 
-    Private Shared Function QueryJournalClosingByID(ByVal connectionString As String, ByVal treeID As Long, ByVal toDate As Date, Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing) As Decimal
+    Private Shared Function QueryJournalClosingByID(ByVal connectionString As String, ByVal treeID As Long, ByVal toDate As Date, Optional ByVal scope As SilaFinancialBranchReadScope = Nothing) As Decimal
         Dim parameterExtra As List(Of SqlParameter) = Nothing
         Dim branchFilter As String = BuildBranchFilterText(scope, "q.BranchID", "@fsClosing", parameterExtra)
         Return SafeDecimal(ExecuteScalar(connectionString,
@@ -425,7 +425,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' <summary>
     ''' Covers every account with no lower date bound, so a balanced journal sums to zero.
     ''' </summary>
-    Private Shared Function QueryTrialBalance(ByVal connectionString As String, ByVal toDate As Date, Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing) As Decimal
+    Private Shared Function QueryTrialBalance(ByVal connectionString As String, ByVal toDate As Date, Optional ByVal scope As SilaFinancialBranchReadScope = Nothing) As Decimal
         Dim parameterExtra As List(Of SqlParameter) = Nothing
         Dim branchFilter As String = BuildBranchFilterText(scope, "q.BranchID", "@fsTrial", parameterExtra)
         Return RoundMoney(SafeDecimal(ExecuteScalar(connectionString,
@@ -439,7 +439,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' CASH_EQUIVALENTS line of the position statement. A missing line reads as 0. Example: opening
     ''' 100, change 40, closing 150 gives a difference of -10 and fails.
     ''' </summary>
-    Private Shared Function ValidateCashFlow(ByVal package As VelratoFinancialStatementPackageResult, ByVal scale As Decimal, ByVal comparative As Boolean) As Boolean
+    Private Shared Function ValidateCashFlow(ByVal package As SilaFinancialStatementPackageResult, ByVal scale As Decimal, ByVal comparative As Boolean) As Boolean
         Dim amountColumn As String = If(comparative, "ComparativeAmount", "CurrentAmount")
         Dim prefix As String = If(comparative, "COMPARATIVE_", "")
         Dim suffix As String = If(comparative, " المقارن", "")
@@ -465,7 +465,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' Returns True without checking when TblTree has no active accounts. Otherwise it returns
     ''' False when any account's cash status differs between flows and position.
     ''' </summary>
-    Private Shared Function ValidateCashAccountScope(ByVal package As VelratoFinancialStatementPackageResult, ByVal request As VelratoFinancialStatementRequest, ByVal sourceConnection As String, ByVal mappingConnection As String, Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing) As Boolean
+    Private Shared Function ValidateCashAccountScope(ByVal package As SilaFinancialStatementPackageResult, ByVal request As SilaFinancialStatementRequest, ByVal sourceConnection As String, ByVal mappingConnection As String, Optional ByVal scope As SilaFinancialBranchReadScope = Nothing) As Boolean
         Dim accounts = LoadClassificationAccounts(sourceConnection)
         If accounts.Count = 0 Then Return True
 
@@ -651,7 +651,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
         Return resolved
     End Function
 
-    Private Shared Function LoadClassificationFigures(ByVal connectionString As String, ByVal request As VelratoFinancialStatementRequest, Optional ByVal scope As VelratoFinancialBranchReadScope = Nothing) As DataTable
+    Private Shared Function LoadClassificationFigures(ByVal connectionString As String, ByVal request As SilaFinancialStatementRequest, Optional ByVal scope As SilaFinancialBranchReadScope = Nothing) As DataTable
         Dim comparativeAvailable As Boolean = HasComparative(request)
         Dim parameterExtra As List(Of SqlParameter) = Nothing
         Dim branchFilter As String = BuildBranchFilterText(scope, "q.BranchID", "@fsClass", parameterExtra)
@@ -674,7 +674,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' The difference is rounded before the tolerance test; the diagnostic amount is actual minus
     ''' expected.
     ''' </summary>
-    Private Shared Function CompareAndAppend(ByVal package As VelratoFinancialStatementPackageResult, ByVal diagnosticCode As String, ByVal statementCode As String, ByVal actual As Decimal, ByVal expected As Decimal, ByVal actualCaption As String, ByVal expectedCaption As String) As Boolean
+    Private Shared Function CompareAndAppend(ByVal package As SilaFinancialStatementPackageResult, ByVal diagnosticCode As String, ByVal statementCode As String, ByVal actual As Decimal, ByVal expected As Decimal, ByVal actualCaption As String, ByVal expectedCaption As String) As Boolean
         Dim difference As Decimal = RoundMoney(actual - expected)
         If Math.Abs(difference) <= AmountTolerance Then Return True
         AddDiagnostic(package, "Error", diagnosticCode, statementCode, "فشل اختبار المطابقة الداخلي: " & actualCaption & " = " & Money(actual) & "، بينما " & expectedCaption & " = " & Money(expected) & ".", difference)
@@ -694,14 +694,14 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
         Return 0D
     End Function
 
-    Private Shared Sub AddDiagnostic(ByVal package As VelratoFinancialStatementPackageResult, ByVal severity As String, ByVal code As String, ByVal statementCode As String, ByVal message As String, Optional ByVal amount As Decimal = 0D)
+    Private Shared Sub AddDiagnostic(ByVal package As SilaFinancialStatementPackageResult, ByVal severity As String, ByVal code As String, ByVal statementCode As String, ByVal message As String, Optional ByVal amount As Decimal = 0D)
         AddDiagnostic(package, severity, code, statementCode, message, 0L, "", amount)
     End Sub
 
     ' Overload تفصيلي لأخطاء التدفقات النقدية كي يسجل حساب المصدر في دفتر
     ' التشخيصات بدلاً من رسالة عامة فقط. المصدر هنا هو الحساب الذي يحدد
     ' نطاق النقد/النشاط؛ وليس بالضرورة الحساب الظاهر ضمن سطر التقرير.
-    Private Shared Sub AddDiagnostic(ByVal package As VelratoFinancialStatementPackageResult, ByVal severity As String, ByVal code As String, ByVal statementCode As String, ByVal message As String, ByVal treeID As Long, ByVal treeName As String, Optional ByVal amount As Decimal = 0D)
+    Private Shared Sub AddDiagnostic(ByVal package As SilaFinancialStatementPackageResult, ByVal severity As String, ByVal code As String, ByVal statementCode As String, ByVal message As String, ByVal treeID As Long, ByVal treeName As String, Optional ByVal amount As Decimal = 0D)
         ' Values are added by position, so they must follow the column order of the Diagnostics
         ' table.
         package.Diagnostics.Rows.Add(severity, code, statementCode, message, treeID, treeName,
@@ -725,7 +725,7 @@ Public NotInheritable Class VelratoFinancialStatementsInternalTestService
     ''' extraParameters is always a new list, even when unscoped. Each query passes its own prefix
     ''' so branch parameters sit beside the query's own names.
     ''' </summary>
-    Private Shared Function BuildBranchFilterText(ByVal scope As VelratoFinancialBranchReadScope, ByVal qualifiedColumn As String, ByVal parameterPrefix As String, ByRef extraParameters As List(Of SqlParameter)) As String
+    Private Shared Function BuildBranchFilterText(ByVal scope As SilaFinancialBranchReadScope, ByVal qualifiedColumn As String, ByVal parameterPrefix As String, ByRef extraParameters As List(Of SqlParameter)) As String
         extraParameters = New List(Of SqlParameter)()
         If scope Is Nothing OrElse Not scope.IsBranchScoped Then Return ""
         Return scope.BuildFilter(qualifiedColumn, parameterPrefix, extraParameters)

@@ -58,19 +58,19 @@ Public NotInheritable Class VelratoFinancialStatementsSchemaService
     ''' Only the period start date decides the edition. For example, a period from 2026-07-01 to
     ''' 2027-06-30 still gets Sme2015, or FullIas1 when fullIfrs is True.
     ''' </summary>
-    Public Shared Function DefaultProfile(ByVal periodStart As Date, Optional ByVal fullIfrs As Boolean = False) As VelratoFinancialReportingProfile
+    Public Shared Function DefaultProfile(ByVal periodStart As Date, Optional ByVal fullIfrs As Boolean = False) As SilaFinancialReportingProfile
         If fullIfrs Then
-            Return If(periodStart.Date >= New Date(2027, 1, 1), VelratoFinancialReportingProfile.FullIfrs18, VelratoFinancialReportingProfile.FullIas1)
+            Return If(periodStart.Date >= New Date(2027, 1, 1), SilaFinancialReportingProfile.FullIfrs18, SilaFinancialReportingProfile.FullIas1)
         End If
-        Return If(periodStart.Date >= New Date(2027, 1, 1), VelratoFinancialReportingProfile.Sme2025, VelratoFinancialReportingProfile.Sme2015)
+        Return If(periodStart.Date >= New Date(2027, 1, 1), SilaFinancialReportingProfile.Sme2025, SilaFinancialReportingProfile.Sme2015)
     End Function
 
-    Public Shared Function ProfileCaption(ByVal profile As VelratoFinancialReportingProfile) As String
+    Public Shared Function ProfileCaption(ByVal profile As SilaFinancialReportingProfile) As String
         Select Case profile
-            Case VelratoFinancialReportingProfile.Sme2015 : Return "IFRS للمنشآت الصغيرة والمتوسطة - إصدار 2015"
-            Case VelratoFinancialReportingProfile.Sme2025 : Return "IFRS للمنشآت الصغيرة والمتوسطة - إصدار 2025"
-            Case VelratoFinancialReportingProfile.FullIas1 : Return "المعايير الدولية الكاملة - IAS 1"
-            Case VelratoFinancialReportingProfile.FullIfrs18 : Return "المعايير الدولية الكاملة - IFRS 18"
+            Case SilaFinancialReportingProfile.Sme2015 : Return "IFRS للمنشآت الصغيرة والمتوسطة - إصدار 2015"
+            Case SilaFinancialReportingProfile.Sme2025 : Return "IFRS للمنشآت الصغيرة والمتوسطة - إصدار 2025"
+            Case SilaFinancialReportingProfile.FullIas1 : Return "المعايير الدولية الكاملة - IAS 1"
+            Case SilaFinancialReportingProfile.FullIfrs18 : Return "المعايير الدولية الكاملة - IFRS 18"
             Case Else : Return ""
         End Select
     End Function
@@ -110,17 +110,17 @@ Public NotInheritable Class VelratoFinancialStatementsSchemaService
     End Function
 
     Public Shared Function SavePeriod(ByVal periodID As Long, ByVal periodName As String, ByVal fromDate As Date, ByVal toDate As Date,
-                                      ByVal periodKind As VelratoFinancialPeriodKind, ByVal profile As VelratoFinancialReportingProfile,
+                                      ByVal periodKind As SilaFinancialPeriodKind, ByVal profile As SilaFinancialReportingProfile,
                                       ByVal displayScale As Decimal, ByVal isFirstOperatingPeriod As Boolean,
                                       Optional ByVal comparativePeriodID As Long = 0,
-                                      Optional ByVal connectionString As String = Nothing) As VelratoFinancialOperationResult
-        If fromDate.Date > toDate.Date Then Return VelratoFinancialOperationResult.Fail("تاريخ بداية الفترة أكبر من تاريخ النهاية.")
-        If String.IsNullOrWhiteSpace(periodName) Then Return VelratoFinancialOperationResult.Fail("أدخل اسم الفترة المالية.")
+                                      Optional ByVal connectionString As String = Nothing) As SilaFinancialOperationResult
+        If fromDate.Date > toDate.Date Then Return SilaFinancialOperationResult.Fail("تاريخ بداية الفترة أكبر من تاريخ النهاية.")
+        If String.IsNullOrWhiteSpace(periodName) Then Return SilaFinancialOperationResult.Fail("أدخل اسم الفترة المالية.")
         ' A zero or negative scale is stored as 1. Precision 18 and scale 3 below match the
         ' decimal(18,3) column.
         If displayScale <= 0 Then displayScale = 1D
         Dim schemaMessage = EnsureSchema(connectionString)
-        If schemaMessage <> "" Then Return VelratoFinancialOperationResult.Fail(schemaMessage)
+        If schemaMessage <> "" Then Return SilaFinancialOperationResult.Fail(schemaMessage)
         Try
             Using c As New SqlConnection(ResolveConnectionString(connectionString))
                 c.Open()
@@ -131,7 +131,7 @@ Public NotInheritable Class VelratoFinancialStatementsSchemaService
                     Using imported As New SqlCommand("SELECT COUNT(1) FROM dbo.TblFinancialStatementPeriod p WHERE p.PeriodID=@PeriodID AND (ISNULL(p.IsImported,0)=1 OR EXISTS(SELECT 1 FROM dbo.TblFinancialStatementIssue i WHERE i.PeriodID=p.PeriodID AND i.StatusCode IN(2,4)))", c)
                         imported.Parameters.Add("@PeriodID", SqlDbType.BigInt).Value = periodID
                         If Convert.ToInt32(imported.ExecuteScalar()) <> 0 Then
-                            Return VelratoFinancialOperationResult.Fail("الفترة السنوية المعتمدة أو المقارنة المستوردة للقراءة فقط. أنشئ إصداراً جديداً أو استخدم معالج إقفال السنة لإنشاء الفترة التالية.")
+                            Return SilaFinancialOperationResult.Fail("الفترة السنوية المعتمدة أو المقارنة المستوردة للقراءة فقط. أنشئ إصداراً جديداً أو استخدم معالج إقفال السنة لإنشاء الفترة التالية.")
                         End If
                     End Using
                 End If
@@ -148,7 +148,7 @@ Public NotInheritable Class VelratoFinancialStatementsSchemaService
                     check.Parameters.Add("@FromDate", SqlDbType.Date).Value = fromDate.Date
                     check.Parameters.Add("@ToDate", SqlDbType.Date).Value = toDate.Date
                     If CInt(check.ExecuteScalar()) <> 0 Then
-                        Return VelratoFinancialOperationResult.Fail("توجد فترة مالية سنوية أخرى متداخلة مع هذا النطاق.")
+                        Return SilaFinancialOperationResult.Fail("توجد فترة مالية سنوية أخرى متداخلة مع هذا النطاق.")
                     End If
                 End Using
                 ' NULLIF stores a comparative ID of 0 as NULL. The insert returns the new IDENTITY
@@ -169,11 +169,11 @@ Public NotInheritable Class VelratoFinancialStatementsSchemaService
                     cmd.Parameters.Add("@IsFirst", SqlDbType.Bit).Value = isFirstOperatingPeriod
                     cmd.Parameters.Add("@ComparativePeriodID", SqlDbType.BigInt).Value = comparativePeriodID
                     cmd.Parameters.Add("@UserID", SqlDbType.BigInt).Value = CurrentUserID()
-                    Return VelratoFinancialOperationResult.Ok(Convert.ToInt64(cmd.ExecuteScalar()), "تم حفظ الفترة المالية.")
+                    Return SilaFinancialOperationResult.Ok(Convert.ToInt64(cmd.ExecuteScalar()), "تم حفظ الفترة المالية.")
                 End Using
             End Using
         Catch ex As Exception
-            Return VelratoFinancialOperationResult.Fail(ex.Message)
+            Return SilaFinancialOperationResult.Fail(ex.Message)
         End Try
     End Function
 
@@ -313,19 +313,19 @@ Public NotInheritable Class VelratoFinancialStatementsSchemaService
         End Try
     End Function
 
-    Public Shared Function LoadPeriodNotes(ByVal periodID As Long, ByVal profile As VelratoFinancialReportingProfile,
+    Public Shared Function LoadPeriodNotes(ByVal periodID As Long, ByVal profile As SilaFinancialReportingProfile,
                                            Optional ByVal connectionString As String = Nothing) As DataTable
         Dim ensureMessage = EnsureSchema(connectionString)
         If ensureMessage <> "" Then Throw New Exception(ensureMessage)
         Return LoadPeriodNotesCore(periodID, profile, connectionString)
     End Function
 
-    Friend Shared Function LoadPeriodNotesReadOnly(ByVal periodID As Long, ByVal profile As VelratoFinancialReportingProfile,
+    Friend Shared Function LoadPeriodNotesReadOnly(ByVal periodID As Long, ByVal profile As SilaFinancialReportingProfile,
                                                    ByVal connectionString As String) As DataTable
         Return LoadPeriodNotesCore(periodID, profile, connectionString)
     End Function
 
-    Private Shared Function LoadPeriodNotesCore(ByVal periodID As Long, ByVal profile As VelratoFinancialReportingProfile,
+    Private Shared Function LoadPeriodNotesCore(ByVal periodID As Long, ByVal profile As SilaFinancialReportingProfile,
                                                 ByVal connectionString As String) As DataTable
         ' The note list is driven by the profile's templates. A period note saved under a code the
         ' profile lacks is never returned, and a soft-deleted period note falls back to the

@@ -3,14 +3,14 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
     Private Const PriorUnclosedLineCode As String = "EQUITY_PRIOR_UNCLOSED"
     Private Const PriorUnclosedCaption As String = "أرباح (خسائر) سنوات سابقة غير مقفلة"
 
-    Private Shared Function BuildPerformance(result As VelratoFinancialStatementPackageResult,
-                                             request As VelratoFinancialStatementRequest,
+    Private Shared Function BuildPerformance(result As SilaFinancialStatementPackageResult,
+                                             request As SilaFinancialStatementRequest,
                                              accounts As Dictionary(Of Long, AccountInfo),
                                              mappings As Dictionary(Of Long, MapInfo),
                                              resolvedCache As Dictionary(Of Long, ResolvedMap),
                                              figures As Dictionary(Of Long, AccountFigures),
                                              definitions As Dictionary(Of String, LineDefinition),
-                                             legacyReference As VelratoLegacyFinalAccountsReference) As PerformanceTotals
+                                             legacyReference As SilaLegacyFinalAccountsReference) As PerformanceTotals
         Dim totals As New PerformanceTotals()
         Dim currentValues = totals.CurrentByCode
         Dim comparativeValues = totals.ComparativeByCode
@@ -85,8 +85,8 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         Return totals
     End Function
 
-    Private Shared Function BuildPosition(result As VelratoFinancialStatementPackageResult,
-                                          request As VelratoFinancialStatementRequest,
+    Private Shared Function BuildPosition(result As SilaFinancialStatementPackageResult,
+                                          request As SilaFinancialStatementRequest,
                                           accounts As Dictionary(Of Long, AccountInfo),
                                           mappings As Dictionary(Of Long, MapInfo),
                                           resolvedCache As Dictionary(Of Long, ResolvedMap),
@@ -94,7 +94,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
                                           definitions As Dictionary(Of String, LineDefinition),
                                           performance As PerformanceTotals,
                                           transferValues As Dictionary(Of String, EquityValues),
-                                          legacyReference As VelratoLegacyFinalAccountsReference) As PositionTotals
+                                          legacyReference As SilaLegacyFinalAccountsReference) As PositionTotals
         Dim totals As New PositionTotals()
         Dim currentValues = totals.CurrentByCode
         Dim comparativeValues = totals.ComparativeByCode
@@ -199,7 +199,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         Return totals
     End Function
 
-    Private Shared Function BuildPositionEquationMessage(result As VelratoFinancialStatementPackageResult, difference As Decimal, comparative As Boolean) As String
+    Private Shared Function BuildPositionEquationMessage(result As SilaFinancialStatementPackageResult, difference As Decimal, comparative As Boolean) As String
         Dim label = "قائمة المركز المالي" & If(comparative, " المقارنة", "")
         Dim message = label & " غير متوازنة: " & If(difference > 0D,
                                                    "الأصول أكبر من الالتزامات وحقوق الملكية بمقدار ",
@@ -256,8 +256,8 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         values("LIABILITIES_EQUITY_TOTAL") = values("LIABILITIES_TOTAL") + values("EQUITY_TOTAL")
     End Sub
 
-    Private Shared Sub BuildEquity(result As VelratoFinancialStatementPackageResult,
-                                   request As VelratoFinancialStatementRequest,
+    Private Shared Sub BuildEquity(result As SilaFinancialStatementPackageResult,
+                                   request As SilaFinancialStatementRequest,
                                    sourceConnection As String,
                                    accounts As Dictionary(Of Long, AccountInfo),
                                    mappings As Dictionary(Of Long, MapInfo),
@@ -265,7 +265,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
                                    figures As Dictionary(Of Long, AccountFigures),
                                    performance As PerformanceTotals,
                                    position As PositionTotals,
-                                   scope As VelratoFinancialBranchReadScope)
+                                   scope As SilaFinancialBranchReadScope)
         ' Equity is read from position totals that already include profit and OCI, so it must be
         ' called after BuildPosition.
         Dim currentEquity = PositionEquityValues(position.CurrentByCode)

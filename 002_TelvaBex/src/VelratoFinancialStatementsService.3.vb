@@ -2,7 +2,7 @@ Imports System.Data
 Imports System.Data.SqlClient
 
 Partial Public NotInheritable Class VelratoFinancialStatementsService
-    Private Shared Function BuildEquityPeriod(connectionString As String, fromDate As Date, toDate As Date, comparative As Boolean, accounts As Dictionary(Of Long, AccountInfo), mappings As Dictionary(Of Long, MapInfo), resolvedCache As Dictionary(Of Long, ResolvedMap), figures As Dictionary(Of Long, AccountFigures), profit As Decimal, oci As Decimal, expectedClosing As EquityValues, scope As VelratoFinancialBranchReadScope, priorUnclosedProfit As Decimal) As EquityPeriodResult
+    Private Shared Function BuildEquityPeriod(connectionString As String, fromDate As Date, toDate As Date, comparative As Boolean, accounts As Dictionary(Of Long, AccountInfo), mappings As Dictionary(Of Long, MapInfo), resolvedCache As Dictionary(Of Long, ResolvedMap), figures As Dictionary(Of Long, AccountFigures), profit As Decimal, oci As Decimal, expectedClosing As EquityValues, scope As SilaFinancialBranchReadScope, priorUnclosedProfit As Decimal) As EquityPeriodResult
         Dim result As New EquityPeriodResult()
         ' Profit not yet closed into equity from earlier periods is counted as opening retained
         ' earnings before any account balances are added.
@@ -69,7 +69,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         Return result
     End Function
 
-    Private Shared Function LoadTaggedTransferValues(connectionString As String, request As VelratoFinancialStatementRequest, accounts As Dictionary(Of Long, AccountInfo), mappings As Dictionary(Of Long, MapInfo), resolvedCache As Dictionary(Of Long, ResolvedMap), scope As VelratoFinancialBranchReadScope) As Dictionary(Of String, EquityValues)
+    Private Shared Function LoadTaggedTransferValues(connectionString As String, request As SilaFinancialStatementRequest, accounts As Dictionary(Of Long, AccountInfo), mappings As Dictionary(Of Long, MapInfo), resolvedCache As Dictionary(Of Long, ResolvedMap), scope As SilaFinancialBranchReadScope) As Dictionary(Of String, EquityValues)
         ' Both keys are seeded up front so callers can index either one, even when the table is
         ' missing or no rows match.
         Dim result = New Dictionary(Of String, EquityValues)(StringComparer.OrdinalIgnoreCase) From {{"CURRENT", New EquityValues()}, {"COMPARATIVE", New EquityValues()}}
@@ -109,7 +109,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         Return result
     End Function
 
-    Private Shared Sub BuildCashFlows(result As VelratoFinancialStatementPackageResult, request As VelratoFinancialStatementRequest, sourceConnection As String, mappingConnection As String, position As PositionTotals, allowSchemaSetup As Boolean, scope As VelratoFinancialBranchReadScope)
+    Private Shared Sub BuildCashFlows(result As SilaFinancialStatementPackageResult, request As SilaFinancialStatementRequest, sourceConnection As String, mappingConnection As String, position As PositionTotals, allowSchemaSetup As Boolean, scope As SilaFinancialBranchReadScope)
         Dim cash = BuildCash(sourceConnection, mappingConnection, request.FromDate, request.ToDate, allowSchemaSetup, scope)
         ' Without comparative dates, this empty build prints as valid, so no comparative error is
         ' raised and the comparative column shows zeros.
@@ -151,7 +151,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         End If
     End Sub
 
-    Private Shared Function BuildCash(sourceConnection As String, mappingConnection As String, fromDate As Date, toDate As Date, allowSchemaSetup As Boolean, scope As VelratoFinancialBranchReadScope) As CashBuild
+    Private Shared Function BuildCash(sourceConnection As String, mappingConnection As String, fromDate As Date, toDate As Date, allowSchemaSetup As Boolean, scope As SilaFinancialBranchReadScope) As CashBuild
         ' Only when both connections point at the same database can VelratoCashFlowService build
         ' the statement, and only that path supports a branch scope.
         If SameDatabase(sourceConnection, mappingConnection) Then

@@ -131,7 +131,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         Return result
     End Function
 
-    Private Shared Sub BuildNotes(result As VelratoFinancialStatementPackageResult, request As VelratoFinancialStatementRequest, mappingConnection As String, accounts As Dictionary(Of Long, AccountInfo), mappings As Dictionary(Of Long, MapInfo), resolvedCache As Dictionary(Of Long, ResolvedMap), figures As Dictionary(Of Long, AccountFigures), allowSchemaSetup As Boolean)
+    Private Shared Sub BuildNotes(result As SilaFinancialStatementPackageResult, request As SilaFinancialStatementRequest, mappingConnection As String, accounts As Dictionary(Of Long, AccountInfo), mappings As Dictionary(Of Long, MapInfo), resolvedCache As Dictionary(Of Long, ResolvedMap), figures As Dictionary(Of Long, AccountFigures), allowSchemaSetup As Boolean)
         Dim notes = If(allowSchemaSetup, VelratoFinancialStatementsSchemaService.LoadPeriodNotes(request.PeriodID, request.Profile, mappingConnection), VelratoFinancialStatementsSchemaService.LoadPeriodNotesReadOnly(request.PeriodID, request.Profile, mappingConnection))
         Dim linked As New Dictionary(Of String, Decimal)(StringComparer.OrdinalIgnoreCase)
         Dim comparativeLinked As New Dictionary(Of String, Decimal)(StringComparer.OrdinalIgnoreCase)
@@ -154,7 +154,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         Next
         ' Note 33 is limited to these two profiles and to periods starting before the cutoff in
         ' the code.
-        Dim showFsrNote33 = (request.Profile = VelratoFinancialReportingProfile.Sme2025 OrElse request.Profile = VelratoFinancialReportingProfile.FullIfrs18) AndAlso request.FromDate.Date < New Date(2027, 1, 1)
+        Dim showFsrNote33 = (request.Profile = SilaFinancialReportingProfile.Sme2025 OrElse request.Profile = SilaFinancialReportingProfile.FullIfrs18) AndAlso request.FromDate.Date < New Date(2027, 1, 1)
         Dim showFsrNote34 = False
         ' Note 34 appears only when an adjustment with StatusCode 2 was posted in a non-deleted
         ' entry dated inside the period.

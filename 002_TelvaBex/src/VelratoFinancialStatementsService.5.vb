@@ -39,7 +39,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         Return table.Rows(0)
     End Function
 
-    Private Shared Function CreateImportedPeriod(sourceDatabase As String, fromDate As Date, toDate As Date, profile As VelratoFinancialReportingProfile, displayScale As Decimal) As VelratoFinancialOperationResult
+    Private Shared Function CreateImportedPeriod(sourceDatabase As String, fromDate As Date, toDate As Date, profile As SilaFinancialReportingProfile, displayScale As Decimal) As SilaFinancialOperationResult
         Try
             Dim existing As Long = SafeLong(ExecuteScalar(CurrentConnectionString(),
                 "SELECT TOP(1) PeriodID FROM dbo.TblFinancialStatementPeriod WHERE IsImported=1 AND SourceDatabaseName=@SourceDatabase AND FromDate=@FromDate AND ToDate=@ToDate AND ISNULL(Del,0)<>1 ORDER BY PeriodID DESC",
@@ -48,7 +48,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
                 New SqlParameter("@ToDate", SqlDbType.Date) With {.Value = toDate.Date}))
             ' An existing imported period for the same source database and dates is reused rather
             ' than duplicated. Rows marked Del=1 are skipped.
-            If existing <> 0 Then Return VelratoFinancialOperationResult.Ok(existing, "")
+            If existing <> 0 Then Return SilaFinancialOperationResult.Ok(existing, "")
             Dim periodID As Long = SafeLong(ExecuteScalar(
                 CurrentConnectionString(),
                 "INSERT INTO dbo.TblFinancialStatementPeriod (PeriodName,FromDate,ToDate,PeriodKind,FrameworkCode,DisplayScale,IsFirstOperatingPeriod,SourceDatabaseName,IsImported,SaveUser,SaveDate,SaveTime,Del) " &
@@ -60,17 +60,17 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
                 New SqlParameter("@Scale", SqlDbType.Decimal) With {.Value = If(displayScale = 0D, 1D, displayScale)},
                 New SqlParameter("@SourceDatabase", SqlDbType.NVarChar, 128) With {.Value = sourceDatabase},
                 New SqlParameter("@UserID", SqlDbType.BigInt) With {.Value = CurrentUserID()}))
-            Return VelratoFinancialOperationResult.Ok(periodID, "")
+            Return SilaFinancialOperationResult.Ok(periodID, "")
         Catch ex As Exception
-            Return VelratoFinancialOperationResult.Fail(ex.Message)
+            Return SilaFinancialOperationResult.Fail(ex.Message)
         End Try
     End Function
 
-    Private Shared Function TryImportApprovedSnapshot(sourceConnection As String, sourceDatabase As String, targetPeriodID As Long, fromDate As Date, toDate As Date) As VelratoFinancialOperationResult
+    Private Shared Function TryImportApprovedSnapshot(sourceConnection As String, sourceDatabase As String, targetPeriodID As Long, fromDate As Date, toDate As Date) As SilaFinancialOperationResult
         ' The result is a failure with an empty message when the source has no issue tables or no
         ' matching issue.
         If Not TableExists(sourceConnection, "TblFinancialStatementIssue") OrElse Not TableExists(sourceConnection, "TblFinancialStatementIssueLine") Then
-            Return VelratoFinancialOperationResult.Fail("")
+            Return SilaFinancialOperationResult.Fail("")
         End If
         ' Only issues with status 2 or 4 whose current dates match exactly are taken. The highest
         ' VersionNo wins.
@@ -78,14 +78,14 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
             "SELECT TOP(1) i.* FROM dbo.TblFinancialStatementIssue i WHERE i.StatusCode IN (2,4) AND i.CurrentFromDate=@FromDate AND i.CurrentToDate=@ToDate ORDER BY i.VersionNo DESC",
             New SqlParameter("@FromDate", SqlDbType.Date) With {.Value = fromDate.Date},
             New SqlParameter("@ToDate", SqlDbType.Date) With {.Value = toDate.Date})
-        If issueTable.Rows.Count = 0 Then Return VelratoFinancialOperationResult.Fail("")
+        If issueTable.Rows.Count = 0 Then Return SilaFinancialOperationResult.Fail("")
 
         Dim sourceIssueID As Long = SafeLong(issueTable.Rows(0)("IssueID"))
         ' The imported period is created or reused before any lines are read from the source.
-        Dim sourcePeriodResult As VelratoFinancialOperationResult = CreateImportedPeriod(sourceDatabase, fromDate, toDate, CType(SafeInteger(issueTable.Rows(0)("ProfileCode")), VelratoFinancialReportingProfile), SafeDecimal(issueTable.Rows(0)("DisplayScale")))
+        Dim sourcePeriodResult As SilaFinancialOperationResult = CreateImportedPeriod(sourceDatabase, fromDate, toDate, CType(SafeInteger(issueTable.Rows(0)("ProfileCode")), SilaFinancialReportingProfile), SafeDecimal(issueTable.Rows(0)("DisplayScale")))
         If Not sourcePeriodResult.Success Then Return sourcePeriodResult
 
-        Dim sourcePackage As New VelratoFinancialStatementPackageResult() With {
+        Dim sourcePackage As New SilaFinancialStatementPackageResult() With {
             .PeriodID = sourcePeriodResult.ID,
             .LedgerFingerprint = SafeText(issueTable.Rows(0)("LedgerFingerprint"))
         }
@@ -108,7 +108,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         End If
         ' The target period is linked to the comparative only after the package has saved
         ' successfully.
-        Dim saveResult As VelratoFinancialOperationResult = SavePreparedPackage(sourcePackage, sourcePeriodResult.ID, sourceDatabase, VelratoFinancialIssueStatus.Imported)
+        Dim saveResult As SilaFinancialOperationResult = SavePreparedPackage(sourcePackage, sourcePeriodResult.ID, sourceDatabase, VelratoFinancialIssueStatus.Imported)
         If saveResult.Success Then
             ExecuteNonQuery(CurrentConnectionString(),
                 "UPDATE dbo.TblFinancialStatementPeriod SET ComparativePeriodID=@ComparativePeriodID WHERE PeriodID=@TargetPeriodID",
@@ -151,7 +151,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         table.Rows.Add(rowKind, movementCode, caption, RoundMoney(current.Capital), RoundMoney(current.Reserves), RoundMoney(current.Retained), RoundMoney(current.Partners), RoundMoney(current.Other), RoundMoney(current.Total()), RoundMoney(comparative.Capital), RoundMoney(comparative.Reserves), RoundMoney(comparative.Retained), RoundMoney(comparative.Partners), RoundMoney(comparative.Other), RoundMoney(comparative.Total()), sortOrder)
     End Sub
 
-    Private Shared Sub AddDiagnostic(result As VelratoFinancialStatementPackageResult, severity As String, code As String, statementCode As String, message As String, Optional treeID As Long = 0, Optional treeName As String = "", Optional amount As Decimal = 0D, Optional qaidID As Long = 0, Optional idNumber As Long = 0)
+    Private Shared Sub AddDiagnostic(result As SilaFinancialStatementPackageResult, severity As String, code As String, statementCode As String, message As String, Optional treeID As Long = 0, Optional treeName As String = "", Optional amount As Decimal = 0D, Optional qaidID As Long = 0, Optional idNumber As Long = 0)
         result.Diagnostics.Rows.Add(severity, code, statementCode, message, treeID, treeName, RoundMoney(amount), qaidID, idNumber, VelratoFinancialDiagnosticPolicy.KindText(severity, code), VelratoFinancialDiagnosticPolicy.CanOverride(severity, code))
     End Sub
 
@@ -263,7 +263,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         New SqlParameter("@Boundary", SqlDbType.Date) With {.Value = boundary.Date}))
     End Function
 
-    Private Shared Function LoadCashJournalRows(connectionString As String, cashIDs As List(Of Long), fromDate As Date, toDate As Date, Optional scope As VelratoFinancialBranchReadScope = Nothing) As DataTable
+    Private Shared Function LoadCashJournalRows(connectionString As String, cashIDs As List(Of Long), fromDate As Date, toDate As Date, Optional scope As SilaFinancialBranchReadScope = Nothing) As DataTable
         Dim branchParams As List(Of SqlParameter) = Nothing
         Dim branchFilter As String = BuildBranchFilterText(scope, "q.BranchID", "@fsCashRows", branchParams)
         ' The CTE picks every journal with at least one line on a cash account in the period. The
@@ -286,7 +286,7 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
     End Function
 
 
-    Private Shared Function PackageSnapshotSignature(package As VelratoFinancialStatementPackageResult) As String
+    Private Shared Function PackageSnapshotSignature(package As SilaFinancialStatementPackageResult) As String
         ' A Nothing package gives an empty string instead of a hash.
         If package Is Nothing Then Return ""
         Dim builder As New StringBuilder()

@@ -120,14 +120,14 @@ Partial Public NotInheritable Class VelratoFinancialStatementsService
         ''' The initializer runs once per instance, so each CashBuild gets its own new table and
         ''' never writes into another build's lines.
         ''' </summary>
-        Public Property Lines As DataTable = VelratoFinancialStatementPackageResult.CreateStatementTable("CashPart")
+        Public Property Lines As DataTable = SilaFinancialStatementPackageResult.CreateStatementTable("CashPart")
         Public Property OpeningCash As Decimal
         Public Property ClosingCash As Decimal
         Public Property CanPrint As Boolean
         Public Property Message As String
     End Class
     Private Class ImportedComparativeSnapshot
-        Public Property Package As VelratoFinancialStatementPackageResult
+        Public Property Package As SilaFinancialStatementPackageResult
         Public Property DisplayScale As Decimal
     End Class
 

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 
 Partial Public NotInheritable Class VelratoFinancialStatementsService
 
-    Private Shared Sub ApplyImportedComparative(target As VelratoFinancialStatementPackageResult, snapshot As ImportedComparativeSnapshot, targetScale As Decimal)
+    Private Shared Sub ApplyImportedComparative(target As SilaFinancialStatementPackageResult, snapshot As ImportedComparativeSnapshot, targetScale As Decimal)
 
         If target Is Nothing OrElse snapshot Is Nothing OrElse snapshot.Package Is Nothing Then
             Return

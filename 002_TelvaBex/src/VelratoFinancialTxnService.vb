@@ -180,8 +180,8 @@ Public NotInheritable Class VelratoFinancialTxnService
     ''' A refusal carries a code for callers and a message for the user, and is returned rather than
     ''' thrown.
     ''' </summary>
-    Private Shared Function Refused(code As String, message As String) As VelratoFinancialTxnResult
-        Return New VelratoFinancialTxnResult With {.Succeeded = False, .Code = code, .Message = message}
+    Private Shared Function Refused(code As String, message As String) As SilaFinancialTxnResult
+        Return New SilaFinancialTxnResult With {.Succeeded = False, .Code = code, .Message = message}
     End Function
 
     ''' <summary>
@@ -204,7 +204,7 @@ Public NotInheritable Class VelratoFinancialTxnService
 
     ' Open shift of a shift employee; refuses when no shift is open.
     ' Users who are not shift employees get 0.
-    Private Shared Function OpenShiftOf(c As SqlConnection, tx As SqlTransaction, userNo As Long, ByRef refusal As VelratoFinancialTxnResult) As Long
+    Private Shared Function OpenShiftOf(c As SqlConnection, tx As SqlTransaction, userNo As Long, ByRef refusal As SilaFinancialTxnResult) As Long
         refusal = Nothing
         ' User 0, or a database without the shift-employee column, needs no shift and gets 0 with
         ' no refusal.
@@ -228,8 +228,8 @@ Public NotInheritable Class VelratoFinancialTxnService
 
     ''' <summary>Line totals and the header's derived sides: the header takes
     ''' credit equal to the lines' debit and debit equal to their credit.</summary>
-    Public Shared Function ComputeTotals(draft As VelratoFinancialTxnDraft) As VelratoFinancialTxnTotals
-        Dim totals As New VelratoFinancialTxnTotals
+    Public Shared Function ComputeTotals(draft As SilaFinancialTxnDraft) As SilaFinancialTxnTotals
+        Dim totals As New SilaFinancialTxnTotals
         If draft Is Nothing Then Return totals
         For Each line In draft.Lines
             If line Is Nothing Then Continue For
@@ -247,9 +247,9 @@ Public NotInheritable Class VelratoFinancialTxnService
     ' Validates a draft against the company books and converts it into a flat
     ' database plan: line amounts in the document and the base currency, and
     ' the header lines derived from the line totals.
-    Private Shared Function PlanDraft(c As SqlConnection, cs As String, draft As VelratoFinancialTxnDraft, userNo As Long,
-                    sessionBranchId As Long, rights As VelratoFinancialTxnRights, ByRef plan As Plan,
-                    Optional tx As SqlTransaction = Nothing, Optional classes As IDictionary(Of Long, String) = Nothing) As VelratoFinancialTxnResult
+    Private Shared Function PlanDraft(c As SqlConnection, cs As String, draft As SilaFinancialTxnDraft, userNo As Long,
+                    sessionBranchId As Long, rights As SilaFinancialTxnRights, ByRef plan As Plan,
+                    Optional tx As SqlTransaction = Nothing, Optional classes As IDictionary(Of Long, String) = Nothing) As SilaFinancialTxnResult
         ' plan is set only when every check passes; any refusal leaves it Nothing.
         plan = Nothing
         If draft Is Nothing Then Return Refused("DRAFT", "بيانات السند ناقصة.")
@@ -314,7 +314,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         If needCost AndAlso costCenter <= 0 Then Return Refused("COST_CENTER", "مركز التكلفة مطلوب في هذه الشركة؛ اختره في رأس السند.")
 
         ' ----- Lines ---------------------------------------------------------
-        Dim accounts As New Dictionary(Of Long, VelratoAccountTxnAccount)
+        Dim accounts As New Dictionary(Of Long, SilaAccountTxnAccount)
         Dim totalMaC, totalDaC, totalMa, totalDa As Decimal
         Dim rowNo = 0
         For Each line In draft.Lines
@@ -338,7 +338,7 @@ Public NotInheritable Class VelratoFinancialTxnService
             ' drops every line on the header account while reading.
             If line.TreeID = draft.HeaderTreeID Then Return Refused("ACCOUNT", prefix & "لا يُكتب سطر على الحساب الرئيسي نفسه؛ سطره يُحسب تلقائيًا.")
 
-            Dim account As VelratoAccountTxnAccount = Nothing
+            Dim account As SilaAccountTxnAccount = Nothing
             ' Each account is read once per plan, however many lines use it.
             If Not accounts.TryGetValue(line.TreeID, account) Then
                 account = ReadPlannedAccount(c, tx, cs, line.TreeID, userNo, classes)
@@ -414,7 +414,7 @@ Public NotInheritable Class VelratoFinancialTxnService
     ' Inside a transaction with preloaded classes, the account class is taken
     ' from the nearest classified ancestor, else from the preloaded map.
     Private Shared Function ReadPlannedAccount(c As SqlConnection, tx As SqlTransaction, cs As String, treeID As Long,
-                    userNo As Long, classes As IDictionary(Of Long, String)) As VelratoAccountTxnAccount
+                    userNo As Long, classes As IDictionary(Of Long, String)) As SilaAccountTxnAccount
         ' Outside a transaction, or without a preloaded class map, the general account reader
         ' resolves the class itself.
         If tx Is Nothing OrElse classes Is Nothing Then Return VelratoAccountTransactionService.ReadAccount(c, tx, cs, treeID, userNo)
@@ -437,15 +437,15 @@ Public NotInheritable Class VelratoFinancialTxnService
 
 #Region "Save"
 
-    Public Shared Function Save(cs As String, draft As VelratoFinancialTxnDraft, userNo As Long, asApproved As Boolean, sessionBranchId As Long) As VelratoFinancialTxnResult
-        Return Save(cs, draft, userNo, asApproved, sessionBranchId, VelratoFinancialTxnRights.ForMutation(cs, userNo))
+    Public Shared Function Save(cs As String, draft As SilaFinancialTxnDraft, userNo As Long, asApproved As Boolean, sessionBranchId As Long) As SilaFinancialTxnResult
+        Return Save(cs, draft, userNo, asApproved, sessionBranchId, SilaFinancialTxnRights.ForMutation(cs, userNo))
     End Function
 
     ''' <summary>
     ''' Rights are checked before any connection opens. Access is always required, then Create or
     ''' EditDraft depending on whether the draft has an id, and Approve when approval is asked for.
     ''' </summary>
-    Friend Shared Function Save(cs As String, draft As VelratoFinancialTxnDraft, userNo As Long, asApproved As Boolean, sessionBranchId As Long, rights As VelratoFinancialTxnRights, Optional writeHistory As Boolean = True) As VelratoFinancialTxnResult
+    Friend Shared Function Save(cs As String, draft As SilaFinancialTxnDraft, userNo As Long, asApproved As Boolean, sessionBranchId As Long, rights As SilaFinancialTxnRights, Optional writeHistory As Boolean = True) As SilaFinancialTxnResult
         If rights Is Nothing OrElse Not rights.Access Then Return Refused("RIGHTS", "ليس لديك صلاحية فتح «سند مالي».")
         If draft Is Nothing Then Return Refused("DRAFT", "بيانات السند ناقصة.")
         Dim isCreate = draft.FinancialTxnID <= 0
@@ -492,7 +492,7 @@ Public NotInheritable Class VelratoFinancialTxnService
                 ' the write.
                 Using tx = c.BeginTransaction(IsolationLevel.Serializable)
                     Try
-                        Dim shiftRefusal As VelratoFinancialTxnResult = Nothing
+                        Dim shiftRefusal As SilaFinancialTxnResult = Nothing
                         Dim shift = OpenShiftOf(c, tx, userNo, shiftRefusal)
                         If shiftRefusal IsNot Nothing Then
                             tx.Rollback()
@@ -523,7 +523,7 @@ Public NotInheritable Class VelratoFinancialTxnService
                             tx.Rollback()
                             Return headerBookRefusal
                         End If
-                        Dim result As VelratoFinancialTxnResult
+                        Dim result As SilaFinancialTxnResult
                         If isCreate Then
                             ' This second token check runs under UPDLOCK,HOLDLOCK inside the
                             ' serializable transaction. Two submissions of the same token that
@@ -587,7 +587,7 @@ Public NotInheritable Class VelratoFinancialTxnService
 
     ' After the commit an error leaves the outcome unknown; before it, the
     ' error becomes the refusal.
-    Private Shared Function Failure(ex As Exception, committed As Boolean) As VelratoFinancialTxnResult
+    Private Shared Function Failure(ex As Exception, committed As Boolean) As SilaFinancialTxnResult
         ' Once Commit has been called, an error cannot tell whether the data was saved. The
         ' message asks the user to reopen the document before trying again.
         If committed Then Return Refused("COMMIT_UNKNOWN", "لم يصل تأكيد الحفظ وقد يكون السند حُفظ؛ أعد فتحه قبل المحاولة مرة أخرى.")
@@ -596,16 +596,16 @@ Public NotInheritable Class VelratoFinancialTxnService
 
     ' A re-submission with the same save token returns the document already
     ' saved under it instead of a second one.
-    Private Shared Function ExistingByToken(c As SqlConnection, tx As SqlTransaction, token As Guid) As VelratoFinancialTxnResult
+    Private Shared Function ExistingByToken(c As SqlConnection, tx As SqlTransaction, token As Guid) As SilaFinancialTxnResult
         ' Inside a transaction, UPDLOCK,HOLDLOCK keeps the token row locked until commit, or the
         ' empty range where that row would go. IsLocked comes from the entry's QaidDon.
         Dim dt = Table(c, tx, "SELECT TOP(1) f.FinancialTxnID, f.DocumentType, f.QaidID, f.DocumentNo, f.DocumentWait, ISNULL(n.QaidDon,0) AS QaidDon FROM dbo.TblFinancialTxn f WITH(UPDLOCK,HOLDLOCK) LEFT JOIN dbo.TblQaidNo n ON n.QaidID=f.QaidID WHERE f.SaveToken=@t", "@t", token)
         If dt.Rows.Count = 0 Then Return Nothing
         Dim row = dt.Rows(0)
-        Return New VelratoFinancialTxnResult With {.Succeeded = True, .AlreadySaved = True, .Code = "ALREADY", .FinancialTxnID = Num(row("FinancialTxnID")), .SheetID = Num(row("DocumentType")), .QaidID = Num(row("QaidID")), .DocumentNo = Txt(row("DocumentNo")), .IsPending = (Num(row("DocumentWait")) = 1), .IsLocked = (Num(row("QaidDon")) <> 0), .Message = "هذا السند حُفظ من قبل؛ أُعيد السند نفسه رقم " & Txt(row("DocumentNo")) & " دون تكرار."}
+        Return New SilaFinancialTxnResult With {.Succeeded = True, .AlreadySaved = True, .Code = "ALREADY", .FinancialTxnID = Num(row("FinancialTxnID")), .SheetID = Num(row("DocumentType")), .QaidID = Num(row("QaidID")), .DocumentNo = Txt(row("DocumentNo")), .IsPending = (Num(row("DocumentWait")) = 1), .IsLocked = (Num(row("QaidDon")) <> 0), .Message = "هذا السند حُفظ من قبل؛ أُعيد السند نفسه رقم " & Txt(row("DocumentNo")) & " دون تكرار."}
     End Function
 
-    Private Shared Function InsertDocument(c As SqlConnection, tx As SqlTransaction, draft As VelratoFinancialTxnDraft, plan As Plan, userNo As Long, shift As Long) As VelratoFinancialTxnResult
+    Private Shared Function InsertDocument(c As SqlConnection, tx As SqlTransaction, draft As SilaFinancialTxnDraft, plan As Plan, userNo As Long, shift As Long) As SilaFinancialTxnResult
         Dim sheetId = Num(plan.Sheet("SheetID"))
         ' Takes a transaction-owned application lock named after the book, so only one save at a
         ' time numbers documents in one book. The commit or rollback releases it. After 20 seconds
@@ -661,7 +661,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         ' Lines are written last and all are pending (DocumentWait 1); approval is a separate
         ' step.
         InsertLines(c, tx, plan, qaidId, sheetId, financialTxnId, draft.BranchID)
-        Return New VelratoFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = documentNo, .IsPending = True}
+        Return New SilaFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = documentNo, .IsPending = True}
     End Function
 
     Private Shared Sub InsertLines(c As SqlConnection, tx As SqlTransaction, plan As Plan, qaidId As Long, sheetId As Long, documentId As Long, branchId As Long)
@@ -684,7 +684,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         Next
     End Sub
 
-    Private Shared Function ReplacePending(c As SqlConnection, tx As SqlTransaction, draft As VelratoFinancialTxnDraft, plan As Plan, userNo As Long) As VelratoFinancialTxnResult
+    Private Shared Function ReplacePending(c As SqlConnection, tx As SqlTransaction, draft As SilaFinancialTxnDraft, plan As Plan, userNo As Long) As SilaFinancialTxnResult
         Dim sheetId = Num(plan.Sheet("SheetID"))
         ' ReadHeader locks the voucher and entry rows for the rest of the transaction.
         Dim header = ReadHeader(c, tx, sheetId, draft.FinancialTxnID)
@@ -731,18 +731,18 @@ Public NotInheritable Class VelratoFinancialTxnService
         Run(c, tx, "DELETE FROM dbo.TblQaid WHERE QaidID=@q", "@q", qaidId)
         ' The lines keep the same QaidID. Only TblQaid rows change; the entry header row stays.
         InsertLines(c, tx, plan, qaidId, sheetId, draft.FinancialTxnID, draft.BranchID)
-        Return New VelratoFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = draft.FinancialTxnID, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = Txt(header("DocumentNo")), .IsPending = True}
+        Return New SilaFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = draft.FinancialTxnID, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = Txt(header("DocumentNo")), .IsPending = True}
     End Function
 
     ' Cleared reminder parts are stored as SQL NULL; a time or lead without
     ' a reminder date is dropped.
-    Private Shared Function ReminderDateOf(draft As VelratoFinancialTxnDraft) As Object
+    Private Shared Function ReminderDateOf(draft As SilaFinancialTxnDraft) As Object
         ' A missing reminder date, or one before 2000, clears the reminder date.
         If draft Is Nothing OrElse Not draft.ReminderDate.HasValue OrElse draft.ReminderDate.Value.Year < 2000 Then Return DBNull.Value
         Return draft.ReminderDate.Value.Date
     End Function
 
-    Private Shared Function ReminderTimeOf(draft As VelratoFinancialTxnDraft) As Object
+    Private Shared Function ReminderTimeOf(draft As SilaFinancialTxnDraft) As Object
         ' A time is kept only with a date and only when above zero, so 00:00 means no time.
         ' Seconds are dropped: 09:30:45 is stored as 09:30.
         If draft Is Nothing OrElse Not draft.ReminderDate.HasValue OrElse Not draft.ReminderTime.HasValue OrElse draft.ReminderTime.Value <= TimeSpan.Zero Then Return DBNull.Value
@@ -750,13 +750,13 @@ Public NotInheritable Class VelratoFinancialTxnService
         Return New TimeSpan(value.Hours, value.Minutes, 0)
     End Function
 
-    Private Shared Function ReminderNoteOf(draft As VelratoFinancialTxnDraft) As Object
+    Private Shared Function ReminderNoteOf(draft As SilaFinancialTxnDraft) As Object
         ' A blank note is stored as NULL.
         Dim note = If(draft Is Nothing OrElse draft.ReminderNote Is Nothing, "", draft.ReminderNote.Trim())
         Return If(note = "", CType(DBNull.Value, Object), note)
     End Function
 
-    Private Shared Function ReminderLeadOf(draft As VelratoFinancialTxnDraft) As Object
+    Private Shared Function ReminderLeadOf(draft As SilaFinancialTxnDraft) As Object
         ' Lead minutes need a date. Negative values become NULL, and 0 is kept.
         If draft Is Nothing OrElse Not draft.ReminderDate.HasValue OrElse Not draft.ReminderLeadMinutes.HasValue OrElse draft.ReminderLeadMinutes.Value < 0 Then Return DBNull.Value
         Return draft.ReminderLeadMinutes.Value
@@ -773,7 +773,7 @@ Public NotInheritable Class VelratoFinancialTxnService
     ' Locks, validates and approves one document inside a transaction: book
     ' account checks, balance check, shift stamping, the shared posting state,
     ' then the balance and currency refresh.
-    Private Shared Function ApproveWithin(c As SqlConnection, tx As SqlTransaction, sheet As DataRow, financialTxnId As Long, userNo As Long, shift As Long, canOverrideBookGroup As Boolean) As VelratoFinancialTxnResult
+    Private Shared Function ApproveWithin(c As SqlConnection, tx As SqlTransaction, sheet As DataRow, financialTxnId As Long, userNo As Long, shift As Long, canOverrideBookGroup As Boolean) As SilaFinancialTxnResult
         Dim sheetId = Num(sheet("SheetID"))
         Dim header = ReadHeader(c, tx, sheetId, financialTxnId)
         If header Is Nothing Then Return Refused("NOT_FOUND", "السند غير موجود أو حُذف.")
@@ -802,7 +802,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         ' The entry's posting state changes first, using the value DocumentWait takes below: 0
         ' here, 1 on unapprove. A non-empty code means the stored lines changed, and nothing more
         ' is written.
-        Dim postStateCode = VelratoQaidDocumentCommandService.SetPostingStateWithin(c, tx, qaidId, sheetId, 0, userNo)
+        Dim postStateCode = SilaQaidDocumentCommandService.SetPostingStateWithin(c, tx, qaidId, sheetId, 0, userNo)
         If postStateCode = "NO_PERSISTED_LINES" Then Return Refused("LINES", "لا يُعتمد سند بلا أسطر.")
         If postStateCode <> "" Then Return Refused("CHANGED", "تغيّر السند أثناء الاعتماد (" & postStateCode & ")؛ لم يُعتمد. أعد فتحه.")
         Dim now = DateTime.Now
@@ -813,7 +813,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         ' The currency cost is recalculated on every approval, even when the balance refresh is
         ' skipped.
         RecalculateCurrency(c, tx, header)
-        Return New VelratoFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = Txt(header("DocumentNo")), .IsPending = False}
+        Return New SilaFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = Txt(header("DocumentNo")), .IsPending = False}
     End Function
 
     Private Shared Sub RecalculateCurrency(c As SqlConnection, tx As SqlTransaction, header As DataRow)
@@ -826,17 +826,17 @@ Public NotInheritable Class VelratoFinancialTxnService
 
 #Region "DocumentLifecycle"
 
-    Public Shared Function Approve(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long) As VelratoFinancialTxnResult
-        Return Approve(cs, sheetId, financialTxnId, userNo, VelratoFinancialTxnRights.ForMutation(cs, userNo))
+    Public Shared Function Approve(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long) As SilaFinancialTxnResult
+        Return Approve(cs, sheetId, financialTxnId, userNo, SilaFinancialTxnRights.ForMutation(cs, userNo))
     End Function
 
-    Friend Shared Function Approve(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long, rights As VelratoFinancialTxnRights) As VelratoFinancialTxnResult
+    Friend Shared Function Approve(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long, rights As SilaFinancialTxnRights) As SilaFinancialTxnResult
         ' Rights are checked before any connection opens. The shift is checked inside the
         ' transaction, so it counts at approval time.
         If rights Is Nothing OrElse Not rights.Access OrElse Not rights.Approve Then Return Refused("RIGHTS", "ليس لديك صلاحية اعتماد «سند مالي».")
         Return RunAction(cs, sheetId, financialTxnId, userNo, "اعتماد سند مالي",
             Function(c, tx, sheet)
-                Dim shiftRefusal As VelratoFinancialTxnResult = Nothing
+                Dim shiftRefusal As SilaFinancialTxnResult = Nothing
                 Dim shift = OpenShiftOf(c, tx, userNo, shiftRefusal)
                 If shiftRefusal IsNot Nothing Then Return shiftRefusal
                 Dim result = ApproveWithin(c, tx, sheet, financialTxnId, userNo, shift, rights.OverrideBookAccountGroup)
@@ -848,7 +848,7 @@ Public NotInheritable Class VelratoFinancialTxnService
     ''' <summary>Approves a pending document inside the caller's open
     ''' connection and transaction through ApproveWithin, so the approval
     ''' commits or rolls back together with the caller's work.</summary>
-    Friend Shared Function ApproveInTransaction(c As SqlConnection, tx As SqlTransaction, sheetId As Long, financialTxnId As Long, userNo As Long, rights As VelratoFinancialTxnRights) As VelratoFinancialTxnResult
+    Friend Shared Function ApproveInTransaction(c As SqlConnection, tx As SqlTransaction, sheetId As Long, financialTxnId As Long, userNo As Long, rights As SilaFinancialTxnRights) As SilaFinancialTxnResult
         If rights Is Nothing OrElse Not rights.Access OrElse Not rights.Approve Then Return Refused("RIGHTS", "ليس لديك صلاحية اعتماد «سند مالي».")
         ' The transaction must belong to the given open connection for the approval to commit or
         ' roll back with the caller's work.
@@ -863,7 +863,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         ' The book must exist, must not be deleted, and must be of DocumentKind.
         If sheet.Rows.Count <> 1 Then Return Refused("BOOK", "الدفتر ليس دفتر سند مالي.")
         VelratoStoreRepository.DemandWritable(c, tx)
-        Dim shiftRefusal As VelratoFinancialTxnResult = Nothing
+        Dim shiftRefusal As SilaFinancialTxnResult = Nothing
         Dim shift = OpenShiftOf(c, tx, userNo, shiftRefusal)
         If shiftRefusal IsNot Nothing Then Return shiftRefusal
         Dim result = ApproveWithin(c, tx, sheet.Rows(0), financialTxnId, userNo, shift, rights.OverrideBookAccountGroup)
@@ -871,13 +871,13 @@ Public NotInheritable Class VelratoFinancialTxnService
         Return result
     End Function
 
-    Public Shared Function Unapprove(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long) As VelratoFinancialTxnResult
+    Public Shared Function Unapprove(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long) As SilaFinancialTxnResult
         ' Unapprove, lock and delete take their rights from the current session, while Save and
         ' Approve use ForMutation.
-        Return Unapprove(cs, sheetId, financialTxnId, userNo, VelratoFinancialTxnRights.FromCurrentSession())
+        Return Unapprove(cs, sheetId, financialTxnId, userNo, SilaFinancialTxnRights.FromCurrentSession())
     End Function
 
-    Friend Shared Function Unapprove(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long, rights As VelratoFinancialTxnRights, Optional writeHistory As Boolean = True) As VelratoFinancialTxnResult
+    Friend Shared Function Unapprove(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long, rights As SilaFinancialTxnRights, Optional writeHistory As Boolean = True) As SilaFinancialTxnResult
         If rights Is Nothing OrElse Not rights.Access OrElse Not rights.Cancel Then Return Refused("RIGHTS", "ليس لديك صلاحية إلغاء اعتماد «سند مالي».")
         Return RunAction(cs, sheetId, financialTxnId, userNo, "إلغاء اعتماد سند مالي",
             Function(c, tx, sheet)
@@ -889,26 +889,26 @@ Public NotInheritable Class VelratoFinancialTxnService
                 Dim qaidId = Num(header("QaidID"))
                 ' The posting state changes first, so the balance refresh below sees the entry as
                 ' pending again.
-                Dim postStateCode = VelratoQaidDocumentCommandService.SetPostingStateWithin(c, tx, qaidId, sheetId, 1, userNo)
+                Dim postStateCode = SilaQaidDocumentCommandService.SetPostingStateWithin(c, tx, qaidId, sheetId, 1, userNo)
                 If postStateCode <> "" Then Return Refused("CHANGED", "تغيّر السند أثناء إلغاء الاعتماد (" & postStateCode & ")؛ أعد فتحه.")
                 Dim now = DateTime.Now
                 Run(c, tx, "UPDATE dbo.TblFinancialTxn SET DocumentWait=1,EditUser=@u,EditDate=@d,EditTime=@t WHERE DocumentType=@s AND FinancialTxnID=@id", "@u", userNo, "@d", now.Date, "@t", now.TimeOfDay, "@s", sheetId, "@id", financialTxnId)
                 If Not SkipBalances(c, tx) Then VelratoInventoryAtomicOperations.RefreshJournal(qaidId, c, tx)
                 RecalculateCurrency(c, tx, header)
-                Return New VelratoFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = Txt(header("DocumentNo")), .IsPending = True, .Message = "أُلغي اعتماد «سند مالي» رقم " & Txt(header("DocumentNo")) & " وعاد معلّقًا."}
+                Return New SilaFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = Txt(header("DocumentNo")), .IsPending = True, .Message = "أُلغي اعتماد «سند مالي» رقم " & Txt(header("DocumentNo")) & " وعاد معلّقًا."}
             End Function,
             writeHistory)
     End Function
 
-    Public Shared Function Lock(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long) As VelratoFinancialTxnResult
-        Return SetLock(cs, sheetId, financialTxnId, userNo, True, VelratoFinancialTxnRights.FromCurrentSession())
+    Public Shared Function Lock(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long) As SilaFinancialTxnResult
+        Return SetLock(cs, sheetId, financialTxnId, userNo, True, SilaFinancialTxnRights.FromCurrentSession())
     End Function
 
-    Public Shared Function Unlock(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long) As VelratoFinancialTxnResult
-        Return SetLock(cs, sheetId, financialTxnId, userNo, False, VelratoFinancialTxnRights.FromCurrentSession())
+    Public Shared Function Unlock(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long) As SilaFinancialTxnResult
+        Return SetLock(cs, sheetId, financialTxnId, userNo, False, SilaFinancialTxnRights.FromCurrentSession())
     End Function
 
-    Friend Shared Function SetLock(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long, locked As Boolean, rights As VelratoFinancialTxnRights, Optional writeHistory As Boolean = True) As VelratoFinancialTxnResult
+    Friend Shared Function SetLock(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long, locked As Boolean, rights As SilaFinancialTxnRights, Optional writeHistory As Boolean = True) As SilaFinancialTxnResult
         If rights Is Nothing OrElse Not rights.Access OrElse (locked AndAlso Not rights.Lock) OrElse (Not locked AndAlso Not rights.Unlock) Then Return Refused("RIGHTS", If(locked, "ليس لديك صلاحية قفل «سند مالي».", "ليس لديك صلاحية فتح قفل «سند مالي»."))
         Return RunAction(cs, sheetId, financialTxnId, userNo, If(locked, "قفل سند مالي", "فتح قفل سند مالي"),
             Function(c, tx, sheet)
@@ -921,16 +921,16 @@ Public NotInheritable Class VelratoFinancialTxnService
                 ' refresh runs.
                 Run(c, tx, "UPDATE dbo.TblQaidNo SET QaidDon=@v WHERE QaidID=@q", "@v", If(locked, 1, 0), "@q", Num(header("QaidID")))
                 Run(c, tx, "UPDATE dbo.TblFinancialTxn SET EditUser=@u,EditDate=@d,EditTime=@t WHERE DocumentType=@s AND FinancialTxnID=@id", "@u", userNo, "@d", now.Date, "@t", now.TimeOfDay, "@s", sheetId, "@id", financialTxnId)
-                Return New VelratoFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = Num(header("QaidID")), .DocumentNo = Txt(header("DocumentNo")), .IsPending = (Num(header("DocumentWait")) = 1), .IsLocked = locked, .Message = If(locked, "قُفل «سند مالي» رقم ", "فُتح قفل «سند مالي» رقم ") & Txt(header("DocumentNo")) & "."}
+                Return New SilaFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = Num(header("QaidID")), .DocumentNo = Txt(header("DocumentNo")), .IsPending = (Num(header("DocumentWait")) = 1), .IsLocked = locked, .Message = If(locked, "قُفل «سند مالي» رقم ", "فُتح قفل «سند مالي» رقم ") & Txt(header("DocumentNo")) & "."}
             End Function,
             writeHistory)
     End Function
 
-    Public Shared Function Delete(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long) As VelratoFinancialTxnResult
-        Return Delete(cs, sheetId, financialTxnId, userNo, VelratoFinancialTxnRights.FromCurrentSession())
+    Public Shared Function Delete(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long) As SilaFinancialTxnResult
+        Return Delete(cs, sheetId, financialTxnId, userNo, SilaFinancialTxnRights.FromCurrentSession())
     End Function
 
-    Friend Shared Function Delete(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long, rights As VelratoFinancialTxnRights, Optional writeHistory As Boolean = True) As VelratoFinancialTxnResult
+    Friend Shared Function Delete(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long, rights As SilaFinancialTxnRights, Optional writeHistory As Boolean = True) As SilaFinancialTxnResult
         If rights Is Nothing OrElse Not rights.Access OrElse Not rights.Delete Then Return Refused("RIGHTS", "ليس لديك صلاحية حذف «سند مالي».")
         Return RunAction(cs, sheetId, financialTxnId, userNo, "حذف سند مالي",
             Function(c, tx, sheet)
@@ -948,7 +948,7 @@ Public NotInheritable Class VelratoFinancialTxnService
                 If qaidId > 0 Then
                     ' The entry is soft-deleted through the shared service. A non-empty code
                     ' refuses the delete, and RunAction rolls back the voucher's Del flag with it.
-                    Dim postStateCode = VelratoQaidDocumentCommandService.SoftDeleteWithin(c, tx, qaidId)
+                    Dim postStateCode = SilaQaidDocumentCommandService.SoftDeleteWithin(c, tx, qaidId)
                     If postStateCode <> "" Then Return Refused("CHANGED", "تغيّر السند أثناء الحذف (" & postStateCode & ")؛ أعد فتحه.")
                     Run(c, tx, "UPDATE dbo.TblQaidNo SET DeleteUser=@u,DeleteDate=@d,DeleteTime=@t WHERE QaidID=@q", "@u", userNo, "@d", now.Date, "@t", now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture), "@q", qaidId)
                     If wasPending Then
@@ -957,14 +957,14 @@ Public NotInheritable Class VelratoFinancialTxnService
                     End If
                 End If
                 ' The result reports IsPending as True even when an approved document was deleted.
-                Return New VelratoFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = Txt(header("DocumentNo")), .IsPending = True, .Message = "حُذف «سند مالي» رقم " & Txt(header("DocumentNo")) & "."}
+                Return New SilaFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = Txt(header("DocumentNo")), .IsPending = True, .Message = "حُذف «سند مالي» رقم " & Txt(header("DocumentNo")) & "."}
             End Function,
             writeHistory)
     End Function
 
     ''' <summary>The sheet is available (a financial voucher book) inside the
     ''' enclosing transaction; a refusal is reported through <paramref name="refusal"/>.</summary>
-    Private Shared Function WithinSheet(c As SqlConnection, tx As SqlTransaction, sheetId As Long, ByRef refusal As VelratoFinancialTxnResult) As Boolean
+    Private Shared Function WithinSheet(c As SqlConnection, tx As SqlTransaction, sheetId As Long, ByRef refusal As SilaFinancialTxnResult) As Boolean
         refusal = Nothing
         If Not TableExists(c, tx, "TblFinancialTxn") Then
             refusal = Refused("SCHEMA", "تحتاج قاعدة البيانات إلى تحديث لسند مالي؛ أعد تسجيل الدخول بعد تحديث البرنامج.")
@@ -980,9 +980,9 @@ Public NotInheritable Class VelratoFinancialTxnService
 
     ''' <summary>Cancels the approval of one document inside the enclosing
     ''' transaction, with the same checks and side effects as Unapprove.</summary>
-    Friend Shared Function UnapproveWithin(c As SqlConnection, tx As SqlTransaction, sheetId As Long, financialTxnId As Long, userNo As Long, rights As VelratoFinancialTxnRights) As VelratoFinancialTxnResult
+    Friend Shared Function UnapproveWithin(c As SqlConnection, tx As SqlTransaction, sheetId As Long, financialTxnId As Long, userNo As Long, rights As SilaFinancialTxnRights) As SilaFinancialTxnResult
         If rights Is Nothing OrElse Not rights.Access OrElse Not rights.Cancel Then Return Refused("RIGHTS", "ليس لديك صلاحية إلغاء اعتماد «سند مالي».")
-        Dim refusal As VelratoFinancialTxnResult = Nothing
+        Dim refusal As SilaFinancialTxnResult = Nothing
         ' This runs in the caller's transaction and never commits or rolls back. A refusal is
         ' returned, and the caller decides what to do.
         If Not WithinSheet(c, tx, sheetId, refusal) Then Return refusal
@@ -991,20 +991,20 @@ Public NotInheritable Class VelratoFinancialTxnService
         If Num(header("QaidDon")) <> 0 Then Return Refused("LOCKED", "السند مقفل؛ افتح القفل أولًا.")
         If Num(header("DocumentWait")) = 1 Then Return Refused("PENDING", "السند معلّق أصلًا.")
         Dim qaidId = Num(header("QaidID"))
-        Dim postStateCode = VelratoQaidDocumentCommandService.SetPostingStateWithin(c, tx, qaidId, sheetId, 1, userNo)
+        Dim postStateCode = SilaQaidDocumentCommandService.SetPostingStateWithin(c, tx, qaidId, sheetId, 1, userNo)
         If postStateCode <> "" Then Return Refused("CHANGED", "تغيّر السند أثناء إلغاء الاعتماد (" & postStateCode & ")؛ أعد فتحه.")
         Dim now = DateTime.Now
         Run(c, tx, "UPDATE dbo.TblFinancialTxn SET DocumentWait=1,EditUser=@u,EditDate=@d,EditTime=@t WHERE DocumentType=@s AND FinancialTxnID=@id", "@u", userNo, "@d", now.Date, "@t", now.TimeOfDay, "@s", sheetId, "@id", financialTxnId)
         If Not SkipBalances(c, tx) Then VelratoInventoryAtomicOperations.RefreshJournal(qaidId, c, tx)
         RecalculateCurrency(c, tx, header)
-        Return New VelratoFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = Txt(header("DocumentNo")), .IsPending = True, .Message = "أُلغي اعتماد «سند مالي» رقم " & Txt(header("DocumentNo")) & " وعاد معلّقًا."}
+        Return New SilaFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = Txt(header("DocumentNo")), .IsPending = True, .Message = "أُلغي اعتماد «سند مالي» رقم " & Txt(header("DocumentNo")) & " وعاد معلّقًا."}
     End Function
 
     ''' <summary>Deletes one document inside the enclosing transaction: the
     ''' voucher is soft-deleted together with its journal entry.</summary>
-    Friend Shared Function DeleteWithin(c As SqlConnection, tx As SqlTransaction, sheetId As Long, financialTxnId As Long, userNo As Long, rights As VelratoFinancialTxnRights) As VelratoFinancialTxnResult
+    Friend Shared Function DeleteWithin(c As SqlConnection, tx As SqlTransaction, sheetId As Long, financialTxnId As Long, userNo As Long, rights As SilaFinancialTxnRights) As SilaFinancialTxnResult
         If rights Is Nothing OrElse Not rights.Access OrElse Not rights.Delete Then Return Refused("RIGHTS", "ليس لديك صلاحية حذف «سند مالي».")
-        Dim refusal As VelratoFinancialTxnResult = Nothing
+        Dim refusal As SilaFinancialTxnResult = Nothing
         If Not WithinSheet(c, tx, sheetId, refusal) Then Return refusal
         Dim header = ReadHeader(c, tx, sheetId, financialTxnId)
         If header Is Nothing Then Return Refused("NOT_FOUND", "السند غير موجود أو حُذف.")
@@ -1014,7 +1014,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         Dim now = DateTime.Now
         Run(c, tx, "UPDATE dbo.TblFinancialTxn SET Del=1,DeleteUser=@u,DeleteDate=@d,DeleteTime=@t WHERE DocumentType=@s AND FinancialTxnID=@id AND Del=0", "@u", userNo, "@d", now.Date, "@t", now.TimeOfDay, "@s", sheetId, "@id", financialTxnId)
         If qaidId > 0 Then
-            Dim postStateCode = VelratoQaidDocumentCommandService.SoftDeleteWithin(c, tx, qaidId)
+            Dim postStateCode = SilaQaidDocumentCommandService.SoftDeleteWithin(c, tx, qaidId)
             If postStateCode <> "" Then Return Refused("CHANGED", "تغيّر السند أثناء الحذف (" & postStateCode & ")؛ أعد فتحه.")
             Run(c, tx, "UPDATE dbo.TblQaidNo SET DeleteUser=@u,DeleteDate=@d,DeleteTime=@t WHERE QaidID=@q", "@u", userNo, "@d", now.Date, "@t", now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture), "@q", qaidId)
             If wasPending Then
@@ -1022,27 +1022,27 @@ Public NotInheritable Class VelratoFinancialTxnService
                 RecalculateCurrency(c, tx, header)
             End If
         End If
-        Return New VelratoFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = Txt(header("DocumentNo")), .IsPending = True, .Message = "حُذف «سند مالي» رقم " & Txt(header("DocumentNo")) & "."}
+        Return New SilaFinancialTxnResult With {.Succeeded = True, .FinancialTxnID = financialTxnId, .SheetID = sheetId, .QaidID = qaidId, .DocumentNo = Txt(header("DocumentNo")), .IsPending = True, .Message = "حُذف «سند مالي» رقم " & Txt(header("DocumentNo")) & "."}
     End Function
 
     ''' <summary>Replaces an existing pending document inside the enclosing
     ''' transaction with the same validation as Save, and approves it on
     ''' request. Pending party lines are resolved to their posting accounts
     ''' for the plan and restored afterwards.</summary>
-    Friend Shared Function ReplaceWithin(c As SqlConnection, tx As SqlTransaction, cs As String, draft As VelratoFinancialTxnDraft,
-                userNo As Long, asApproved As Boolean, sessionBranchId As Long, rights As VelratoFinancialTxnRights) As VelratoFinancialTxnResult
+    Friend Shared Function ReplaceWithin(c As SqlConnection, tx As SqlTransaction, cs As String, draft As SilaFinancialTxnDraft,
+                userNo As Long, asApproved As Boolean, sessionBranchId As Long, rights As SilaFinancialTxnRights) As SilaFinancialTxnResult
         If rights Is Nothing OrElse Not rights.Access Then Return Refused("RIGHTS", "ليس لديك صلاحية فتح «سند مالي».")
         If draft Is Nothing OrElse draft.FinancialTxnID <= 0 Then Return Refused("DRAFT", "بيانات السند ناقصة.")
         If Not rights.EditDraft Then Return Refused("RIGHTS", "ليس لديك صلاحية تعديل «سند مالي» المعلّق.")
         If asApproved AndAlso Not rights.Approve Then Return Refused("RIGHTS", "ليس لديك صلاحية اعتماد «سند مالي»؛ احفظه معلّقًا ليعتمده من يملك الاعتماد.")
-        Dim refusal As VelratoFinancialTxnResult = Nothing
+        Dim refusal As SilaFinancialTxnResult = Nothing
         If Not WithinSheet(c, tx, draft.SheetID, refusal) Then Return refusal
         Dim tokenLines As New Dictionary(Of VelratoFinancialTxnLine, Long)
         Try
             ' The class map starts empty, so line classes come only from each account's classified
             ' ancestors.
             Dim pendingAccounts As New Dictionary(Of Long, String)()
-            Dim shiftRefusal As VelratoFinancialTxnResult = Nothing
+            Dim shiftRefusal As SilaFinancialTxnResult = Nothing
             Dim shift = OpenShiftOf(c, tx, userNo, shiftRefusal)
             If shiftRefusal IsNot Nothing Then Return shiftRefusal
             ' This is the same party-line resolution as Save; the replaced TreeIDs are restored in
@@ -1076,7 +1076,7 @@ Public NotInheritable Class VelratoFinancialTxnService
     End Function
 
     Private Shared Function RunAction(cs As String, sheetId As Long, financialTxnId As Long, userNo As Long, historyTitle As String,
-            body As Func(Of SqlConnection, SqlTransaction, DataRow, VelratoFinancialTxnResult), Optional writeHistory As Boolean = True) As VelratoFinancialTxnResult
+            body As Func(Of SqlConnection, SqlTransaction, DataRow, SilaFinancialTxnResult), Optional writeHistory As Boolean = True) As SilaFinancialTxnResult
         Dim committed = False
         Try
             Using c As New SqlConnection(cs)
@@ -1114,7 +1114,7 @@ Public NotInheritable Class VelratoFinancialTxnService
         End Try
     End Function
 
-    Private Shared Sub History(sheet As DataRow, result As VelratoFinancialTxnResult, title As String)
+    Private Shared Sub History(sheet As DataRow, result As SilaFinancialTxnResult, title As String)
         Try
             ' Errors here are swallowed, so a committed change is still reported as done.
             SetUserHistory(result.SheetID, result.FinancialTxnID, title, title & ": [ " & Txt(sheet("SheetName")) & " - رقم " & result.DocumentNo & " ]  عند الساعة: " & Date.Now.ToString(Globalization.CultureInfo.InvariantCulture) & " ")
@@ -1127,13 +1127,13 @@ Public NotInheritable Class VelratoFinancialTxnService
 
 #Region "Reading"
 
-    Public Shared Function Load(cs As String, sheetId As Long, financialTxnId As Long) As VelratoFinancialTxnDraft
+    Public Shared Function Load(cs As String, sheetId As Long, financialTxnId As Long) As SilaFinancialTxnDraft
         ' LoadCore itself performs no rights check.
-        If Not VelratoFinancialTxnRights.FromCurrentSession().Access Then Return Nothing
+        If Not SilaFinancialTxnRights.FromCurrentSession().Access Then Return Nothing
         Return LoadCore(cs, sheetId, financialTxnId)
     End Function
 
-    Friend Shared Function LoadCore(cs As String, sheetId As Long, financialTxnId As Long) As VelratoFinancialTxnDraft
+    Friend Shared Function LoadCore(cs As String, sheetId As Long, financialTxnId As Long) As SilaFinancialTxnDraft
         Using c As New SqlConnection(cs)
             c.Open()
             If Not TableExists(c, Nothing, "TblFinancialTxn") Then Return Nothing
@@ -1141,14 +1141,14 @@ Public NotInheritable Class VelratoFinancialTxnService
             Dim dt = Table(c, Nothing, "SELECT f.*, ISNULL(n.QaidDon,0) AS QaidDon, ISNULL(t.TreeName,N'') AS HeaderTreeName FROM dbo.TblFinancialTxn f LEFT JOIN dbo.TblQaidNo n ON n.QaidID=f.QaidID LEFT JOIN dbo.TblTree t ON t.TreeID=f.HeaderTreeID WHERE f.DocumentType=@s AND f.FinancialTxnID=@id", "@s", sheetId, "@id", financialTxnId)
             If dt.Rows.Count <> 1 Then Return Nothing
             Dim r = dt.Rows(0)
-            Dim draft As New VelratoFinancialTxnDraft With {.SheetID = sheetId, .FinancialTxnID = financialTxnId, .DocumentDate = Convert.ToDateTime(r("DocumentDate"), Globalization.CultureInfo.InvariantCulture),
+            Dim draft As New SilaFinancialTxnDraft With {.SheetID = sheetId, .FinancialTxnID = financialTxnId, .DocumentDate = Convert.ToDateTime(r("DocumentDate"), Globalization.CultureInfo.InvariantCulture),
                 .HeaderTreeID = Num(r("HeaderTreeID")), .HeaderTreeCostID = Num(r("HeaderTreeCostID")), .CurrID = Num(r("CurrID")), .CurrSarf = Dec(r("CurrSarf")), .Note = Txt(r("Note")),
                 .BranchID = Num(r("BranchID")), .ProjectID = Num(r("ProjectID")), .ProjectItemID = Num(r("ProjectItemID")),
                 .SaveToken = If(IsDBNull(r("SaveToken")), Guid.Empty, DirectCast(r("SaveToken"), Guid)),
                 .DocumentNo = Txt(r("DocumentNo")), .QaidID = Num(r("QaidID")), .IsPending = (Num(r("DocumentWait")) = 1), .IsLocked = (Num(r("QaidDon")) <> 0),
                 .IsDeleted = (Num(r("Del")) <> 0), .ShiftID = Num(r("ShiftID")), .SaveUser = Num(r("SaveUser")), .HeaderTreeName = Txt(r("HeaderTreeName"))}
             ' The confidentiality level is read off the voucher row when the column exists.
-            draft.DocumentClassification = If(dt.Columns.Contains("DocumentClassification"), VelratoDocumentClassification.Parse(r("DocumentClassification")), VelratoDocumentClassificationLevel.Normal)
+            draft.DocumentClassification = If(dt.Columns.Contains("DocumentClassification"), VelratoDocumentClassification.Parse(r("DocumentClassification")), SilaDocumentClassificationLevel.Normal)
             If dt.Columns.Contains("ReminderDate") AndAlso Not IsDBNull(r("ReminderDate")) Then draft.ReminderDate = Convert.ToDateTime(r("ReminderDate"), Globalization.CultureInfo.InvariantCulture).Date
             If dt.Columns.Contains("ReminderTime") AndAlso Not IsDBNull(r("ReminderTime")) Then draft.ReminderTime = DirectCast(r("ReminderTime"), TimeSpan)
             If dt.Columns.Contains("ReminderNote") Then draft.ReminderNote = If(IsDBNull(r("ReminderNote")), "", Convert.ToString(r("ReminderNote"), Globalization.CultureInfo.InvariantCulture).Trim())
@@ -1173,7 +1173,7 @@ Public NotInheritable Class VelratoFinancialTxnService
     ''' <summary>First, previous, next or last document of the book. A
     ''' non-positive current id behaves as “last” for previous navigation.</summary>
     Public Shared Function Navigate(cs As String, sheetId As Long, currentId As Long, direction As Integer, sessionBranchId As Long) As Long
-        If Not VelratoFinancialTxnRights.FromCurrentSession().Access Then Return 0
+        If Not SilaFinancialTxnRights.FromCurrentSession().Access Then Return 0
         Return NavigateCore(cs, sheetId, currentId, direction, sessionBranchId)
     End Function
 
@@ -1208,7 +1208,7 @@ Public NotInheritable Class VelratoFinancialTxnService
     ''' <summary>The account's movements inside the period, optionally
     ''' narrowed by a branch condition.</summary>
     Public Shared Function ListMovements(cs As String, treeId As Long, fromDate As Date, toDate As Date, Optional branchCondition As String = "") As DataTable
-        If treeId <= 0 OrElse Not VelratoFinancialTxnRights.FromCurrentSession().Access Then Return New DataTable
+        If treeId <= 0 OrElse Not SilaFinancialTxnRights.FromCurrentSession().Access Then Return New DataTable
         Return VelratoAccountTransactionService.LoadMovements(cs, treeId, 0, fromDate, toDate, branchCondition)
     End Function
 
@@ -1227,7 +1227,7 @@ Public NotInheritable Class VelratoFinancialTxnService
     ' (EsalTreeID_ma) when one is set, and the line accounts must lie in the
     ' book's account group (EsalTreeID_da) unless the user holds the
     ' overriding right. Nothing is written on a refusal.
-    Private Shared Function BookAccountRefusal(c As SqlConnection, tx As SqlTransaction, sheetID As Long, headerID As Long, lineIDs As IEnumerable(Of Long), canOverrideBookGroup As Boolean) As VelratoFinancialTxnResult
+    Private Shared Function BookAccountRefusal(c As SqlConnection, tx As SqlTransaction, sheetID As Long, headerID As Long, lineIDs As IEnumerable(Of Long), canOverrideBookGroup As Boolean) As SilaFinancialTxnResult
         ' HOLDLOCK keeps the book row shared-locked until the enclosing transaction ends, so the
         ' checked settings cannot change before commit. With no transaction, the lock lasts only
         ' for this statement. DocumentType 25 equals DocumentKind.
@@ -1250,13 +1250,13 @@ Public NotInheritable Class VelratoFinancialTxnService
 
     ' Creates a financial voucher book: the book row, its numbering table and
     ' the access of the creator's group.
-    Public Shared Function CreateBook(cs As String, sheetName As String, userNo As Long) As VelratoFinancialTxnResult
+    Public Shared Function CreateBook(cs As String, sheetName As String, userNo As Long) As SilaFinancialTxnResult
         ' User 0 is allowed without the permission check.
         Dim allowed = (userNo = 0 OrElse VelratoPermissionEvaluator.CanExecuteLegacyField("BarSheet", False))
         Return CreateBook(cs, sheetName, userNo, allowed)
     End Function
 
-    Friend Shared Function CreateBook(cs As String, sheetName As String, userNo As Long, allowed As Boolean) As VelratoFinancialTxnResult
+    Friend Shared Function CreateBook(cs As String, sheetName As String, userNo As Long, allowed As Boolean) As SilaFinancialTxnResult
         If Not allowed Then Return Refused("RIGHTS", "ليس لديك صلاحية «الدفاتر المالية» لإنشاء دفتر.")
         Dim name = Txt(sheetName)
         If name = "" Then Return Refused("NAME", "اكتب اسم الدفتر.")
@@ -1290,7 +1290,7 @@ Public NotInheritable Class VelratoFinancialTxnService
                             SetUserHistory(0, 0, "إضافة دفتر", "إضافة الدفتر [ " & sheetId.ToString(Globalization.CultureInfo.InvariantCulture) & " - " & name & " ]  عند الساعة: " & Date.Now.ToString(Globalization.CultureInfo.InvariantCulture) & " ")
                         Catch
                         End Try
-                        Return New VelratoFinancialTxnResult With {.Succeeded = True, .SheetID = sheetId, .Message = "أُنشئ دفتر «" & name & "»."}
+                        Return New SilaFinancialTxnResult With {.Succeeded = True, .SheetID = sheetId, .Message = "أُنشئ دفتر «" & name & "»."}
                     Catch
                         If Not committed Then
                             Try

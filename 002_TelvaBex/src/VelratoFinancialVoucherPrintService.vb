@@ -31,7 +31,7 @@ Friend NotInheritable Class VelratoFinancialVoucherPrintService
         Return t
     End Function
 
-    Public Shared Function BuildData(draft As VelratoFinancialTxnDraft, bookName As String, currencyName As String,
+    Public Shared Function BuildData(draft As SilaFinancialTxnDraft, bookName As String, currencyName As String,
                                      costs As IDictionary(Of Long, String)) As DataTable
         If draft Is Nothing Then Throw New ArgumentNullException(NameOf(draft))
         Dim t = DataSchema()
@@ -46,7 +46,7 @@ Friend NotInheritable Class VelratoFinancialVoucherPrintService
         Return t
     End Function
 
-    Private Shared Sub AddLine(data As DataTable, draft As VelratoFinancialTxnDraft, book As String, currency As String,
+    Private Shared Sub AddLine(data As DataTable, draft As SilaFinancialTxnDraft, book As String, currency As String,
                                tree As Long, account As String, cost As Long, note As String, debit As Decimal, credit As Decimal,
                                header As Boolean, costs As IDictionary(Of Long, String))
         Dim r = data.NewRow()
@@ -92,7 +92,7 @@ Friend NotInheritable Class VelratoFinancialVoucherPrintService
     Friend Shared Function LoadAuthorized(cs As String, sheet As Long, document As Long,
                                           useStoredLayout As Boolean,
                                           authorizeWithin As Action(Of SqlConnection, SqlTransaction)) As RptFinancialVoucher
-        Dim draft As VelratoFinancialTxnDraft = Nothing, book = "", currency = "", signature = "",
+        Dim draft As SilaFinancialTxnDraft = Nothing, book = "", currency = "", signature = "",
             creator = "", costs As New Dictionary(Of Long, String), layout As Byte() = Nothing
         Using c As New SqlConnection(cs)
             c.Open()
@@ -108,7 +108,7 @@ Friend NotInheritable Class VelratoFinancialVoucherPrintService
                 ' DocumentType to be 25, so a document from a sheet of another kind finds nothing.
                 If h.Rows.Count <> 1 Then Throw New InvalidOperationException("لم يتم العثور على السند المحفوظ في هذا الدفتر.")
                 Dim r = h.Rows(0)
-                draft = New VelratoFinancialTxnDraft With {
+                draft = New SilaFinancialTxnDraft With {
                     .SheetID = sheet, .FinancialTxnID = document, .DocumentNo = Text(r, "DocumentNo"),
                     .QaidID = CLng(Number(r, "QaidID")), .DocumentDate = Convert.ToDateTime(r("DocumentDate"), CultureInfo.InvariantCulture),
                     .HeaderTreeID = CLng(Number(r, "HeaderTreeID")), .HeaderTreeName = Text(r, "HeaderAccount"),
@@ -158,7 +158,7 @@ Friend NotInheritable Class VelratoFinancialVoucherPrintService
                            creator, signature, layout)
     End Function
 
-    Public Shared Function BuildReport(draft As VelratoFinancialTxnDraft, book As String, currency As String,
+    Public Shared Function BuildReport(draft As SilaFinancialTxnDraft, book As String, currency As String,
                                        costs As IDictionary(Of Long, String), company As DataRow, creator As String,
                                        signature As String, layout As Byte()) As RptFinancialVoucher
         Dim report As New RptFinancialVoucher
@@ -223,7 +223,7 @@ Friend NotInheritable Class VelratoFinancialVoucherPrintService
         Return "العملة: " & currency & If(local, "", "   |   الصرف: " & rate.ToString("0.####", CultureInfo.InvariantCulture))
     End Function
 
-    Private Shared Function StateText(draft As VelratoFinancialTxnDraft) As String
+    Private Shared Function StateText(draft As SilaFinancialTxnDraft) As String
         ' The first true flag wins: deleted, then locked, then pending. Otherwise the voucher is
         ' approved.
         Return If(draft.IsDeleted, "محذوف", If(draft.IsLocked, "مقفل", If(draft.IsPending, "معلق — بلا أثر على الأرصدة", "معتمد")))

@@ -6,7 +6,7 @@ Public Class VelratoFiscalYearClosingStepResult
     Public Property StepName As String
     Public Property StatusText As String
     Public Property IsBlocking As Boolean
-    Public Property StepKind As VelratoFiscalYearClosingStepKind
+    Public Property StepKind As SilaFiscalYearClosingStepKind
     Public Property CanOverride As Boolean
     Public Property Details As String
 End Class
@@ -29,7 +29,7 @@ Public Class VelratoFiscalYearClosingAnalysisResult
     Public Property NewPeriodToDate As Date
     Public Property SuggestedArchiveDatabaseName As String
     Public Property LedgerFingerprint As String
-    Public Property EffectiveOpeningMode As VelratoFiscalYearOpeningMode
+    Public Property EffectiveOpeningMode As SilaFiscalYearOpeningMode
     Public Property OpeningFallbackMessage As String
     Public Property Message As String
     Public Property Steps As DataTable
@@ -62,7 +62,7 @@ Public Class VelratoFiscalYearClosingResult
     Inherits VelratoFiscalYearClosingAnalysisResult
 
     Public Property RunID As Long
-    Public Property Status As VelratoFiscalYearClosingRunStatus
+    Public Property Status As SilaFiscalYearClosingRunStatus
     Public Property ClosingQaidID As Long
     Public Property OpeningQaidID As Long
     Public Property ArchiveDatabaseName As String
@@ -82,7 +82,7 @@ Public Class VelratoFiscalYearClosingResult
             .Success = False,
             .CanExecute = False,
             .RunID = runID,
-            .Status = VelratoFiscalYearClosingRunStatus.Failed,
+            .Status = SilaFiscalYearClosingRunStatus.Failed,
             .Message = If(message, "")
         }
     End Function

@@ -117,7 +117,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
     ''' </summary>
     Private Shared Function CreateRun(connection As SqlConnection,
                                       transaction As SqlTransaction,
-                                      request As VelratoFiscalYearClosingRequest,
+                                      request As SilaFiscalYearClosingRequest,
                                       analysis As VelratoFiscalYearClosingAnalysisResult,
                                       Optional archiveName As String = Nothing) As Long
 
@@ -335,15 +335,15 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
                 connection As SqlConnection,
                 transaction As SqlTransaction,
                 runID As Long,
-                request As VelratoFiscalYearClosingRequest,
+                request As SilaFiscalYearClosingRequest,
                 analysis As VelratoFiscalYearClosingAnalysisResult,
                 ByRef fallbackMessage As String
-            ) As VelratoFiscalYearOpeningMode
+            ) As SilaFiscalYearOpeningMode
 
         fallbackMessage = ""
         Dim effectiveMode = request.OpeningMode
 
-        If effectiveMode = VelratoFiscalYearOpeningMode.LegacyCardBalances Then
+        If effectiveMode = SilaFiscalYearOpeningMode.LegacyCardBalances Then
             CaptureLegacyAccountSnapshot(connection, transaction, runID)
         Else
             ' The savepoint lets a failed journal-based capture be undone inside the same
@@ -359,7 +359,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
                 If request.AcceptOpeningFallback Then
                     transaction.Rollback("BeforeOpeningSnapshot")
                     CaptureLegacyAccountSnapshot(connection, transaction, runID)
-                    effectiveMode = VelratoFiscalYearOpeningMode.LegacyCardBalances
+                    effectiveMode = SilaFiscalYearOpeningMode.LegacyCardBalances
                     fallbackMessage = "تعذر تكوين قيد افتتاحي متوازن، فتم التحول بموافقة المحاسب إلى ترصيد افتتاحي مباشر (دون مستندات): " & ex.Message
                 Else
                     Throw
@@ -369,7 +369,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
 
         ' If the account capture fell back to legacy, the mode is no longer
         ' OpeningJournalAndInventory, so inventory is skipped.
-        If effectiveMode = VelratoFiscalYearOpeningMode.OpeningJournalAndInventory Then
+        If effectiveMode = SilaFiscalYearOpeningMode.OpeningJournalAndInventory Then
             transaction.Save("BeforeInventorySnapshot")
             Try
                 ' Inventory needs the TblFatoraFirstNo table and a non-deleted sheet of
@@ -384,7 +384,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
             Catch ex As Exception
                 If request.AcceptOpeningFallback Then
                     transaction.Rollback("BeforeInventorySnapshot")
-                    effectiveMode = VelratoFiscalYearOpeningMode.OpeningJournalOnly
+                    effectiveMode = SilaFiscalYearOpeningMode.OpeningJournalOnly
                     ' Fallback messages from both stages are kept, on separate lines.
                     If fallbackMessage <> "" Then fallbackMessage &= Environment.NewLine
                     fallbackMessage &= "تعذر تجهيز مخزون أول المدة، فتم التحول بموافقة المحاسب إلى افتتاح بقيد محاسبي: " & ex.Message

@@ -159,7 +159,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
     ''' A rerun reuses a non-deleted annual period with the same dates instead of inserting a
     ''' duplicate.
     ''' </summary>
-    Private Shared Function CreateNextAnnualPeriod(connection As SqlConnection, transaction As SqlTransaction, request As VelratoFiscalYearClosingRequest, analysis As VelratoFiscalYearClosingAnalysisResult, sourceDatabaseName As String) As Long
+    Private Shared Function CreateNextAnnualPeriod(connection As SqlConnection, transaction As SqlTransaction, request As SilaFiscalYearClosingRequest, analysis As VelratoFiscalYearClosingAnalysisResult, sourceDatabaseName As String) As Long
         Dim existing = ToLong(Scalar(connection, transaction, "SELECT TOP(1) PeriodID FROM dbo.TblFinancialStatementPeriod WHERE ISNULL(Del,0)<>1 AND PeriodKind=1 AND FromDate=@FromDate AND ToDate=@ToDate",
                                      Parameter("@FromDate", SqlDbType.Date, analysis.NewPeriodFromDate, 0),
                                      Parameter("@ToDate", SqlDbType.Date, analysis.NewPeriodToDate, 0)))

@@ -279,7 +279,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
         Return " AND ISNULL(" & lineAlias & ".Del,0)<>1 AND ISNULL(" & lineAlias & ".DocumentWait,0)<>1" &
                " AND ISNULL(" & headerAlias & ".Del,0)<>1 AND ISNULL(" & headerAlias & ".DocumentWait,0)<>1 "
     End Function
-    Private Shared Function ResolveConnection(ByVal request As VelratoFiscalYearClosingRequest) As String
+    Private Shared Function ResolveConnection(ByVal request As SilaFiscalYearClosingRequest) As String
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
         Return VelratoFinancialStatementsSchemaService.ResolveConnectionString(request.ConnectionString)
     End Function

@@ -17,7 +17,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
     ''' check, is caught below and becomes a TECHNICAL step, so callers always get a completed
     ''' result and never an exception.
     ''' </summary>
-    Private Shared Function AnalyzeCore(request As VelratoFiscalYearClosingRequest,
+    Private Shared Function AnalyzeCore(request As SilaFiscalYearClosingRequest,
                                         ensureDatabaseSchema As Boolean) As VelratoFiscalYearClosingAnalysisResult
         Dim result As New VelratoFiscalYearClosingAnalysisResult()
         Try
@@ -140,7 +140,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
                 ' the fingerprint still matches.
                 Dim check = If(unchanged,
                                VelratoFinancialStatementsService.ValidateTarheelReady(request.PeriodID),
-                               VelratoFinancialOperationResult.Fail(
+                               SilaFinancialOperationResult.Fail(
                                    "تغيرت القيود بعد الاعتماد. أنشئ واعتمد إصداراً جديداً من شاشة القوائم المالية."))
                 AddStep(result, "APPROVED", "القوائم المالية المعتمدة", unchanged AndAlso check.Success,
                         If(unchanged AndAlso check.Success,
@@ -262,7 +262,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
 
             ' Items with a balance beyond Tolerance but no qualifying movement up to PeriodToDate
             ' cannot be assigned a store.
-            If request.Mode = VelratoFiscalYearClosingMode.SeparateDatabase OrElse request.Mode = VelratoFiscalYearClosingMode.ZeroOnly Then
+            If request.Mode = SilaFiscalYearClosingMode.SeparateDatabase OrElse request.Mode = SilaFiscalYearClosingMode.ZeroOnly Then
                 Dim noStore = ToLong(ExecuteScalarValue(connectionString,
                     "SELECT COUNT(1) FROM dbo.TblItem i WHERE ISNULL(i.Del,0)<>1 AND ABS(ISNULL(i.ItemMelsavel,0))>@Tolerance " &
                     "AND NOT EXISTS(SELECT 1 FROM dbo.TblFatoraHaraka h INNER JOIN dbo.TblFatora f ON h.FatoraID=f.FatoraID AND h.DocumentType=f.DocumentType " &
@@ -280,7 +280,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
                     "SELECT ISNULL(SUM(ISNULL(ItemMelsavel,0)*ISNULL(ItemCost,0)),0) FROM dbo.TblItem WHERE ISNULL(Del,0)<>1"))
                 AddStep(result, "INVENTORY", "لقطة المخزون", True, "قيمة المخزون الجاري حفظها " & stockValue.ToString("n3") & ".", False)
                 AddStep(result, "BACKUP", "النسخ الاحتياطية", True, "سينشئ المحرك نسختين ويتحقق منهما قبل تهيئة قاعدة السنة الجديدة.", False)
-                If request.Mode = VelratoFiscalYearClosingMode.ZeroOnly Then
+                If request.Mode = SilaFiscalYearClosingMode.ZeroOnly Then
                     AddStep(result, "ZERO_ONLY", "طريقة التنفيذ", True, "سيتم تصفير حركة قاعدة التشغيل وإنشاء الافتتاح دون إنشاء قاعدة أرشيف.", False)
                 End If
             Else
@@ -320,7 +320,7 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
         Return result
     End Function
 
-    Private Shared Function OpeningModeDescription(mode As VelratoFiscalYearOpeningMode) As String
+    Private Shared Function OpeningModeDescription(mode As SilaFiscalYearOpeningMode) As String
         Return VelratoFiscalYearOpeningModeText.Description(mode)
     End Function
 
@@ -331,8 +331,8 @@ Partial Public NotInheritable Class VelratoFiscalYearClosingService
     Private Shared Sub AddStep(result As VelratoFiscalYearClosingAnalysisResult, code As String,
                                name As String, passed As Boolean, details As String,
                                Optional canOverride As Boolean = False)
-        Dim kind = If(passed, VelratoFiscalYearClosingStepKind.Passed,
-                      If(canOverride, VelratoFiscalYearClosingStepKind.Warning, VelratoFiscalYearClosingStepKind.Error))
+        Dim kind = If(passed, SilaFiscalYearClosingStepKind.Passed,
+                      If(canOverride, SilaFiscalYearClosingStepKind.Warning, SilaFiscalYearClosingStepKind.Error))
         Dim status = If(passed, "سليم", If(canOverride, "قرار المحاسب", "مانع"))
         result.Steps.Rows.Add(code, name, status, Not passed, CInt(kind), canOverride AndAlso Not passed, details)
     End Sub

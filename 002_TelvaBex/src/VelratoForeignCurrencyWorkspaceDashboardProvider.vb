@@ -1,6 +1,6 @@
 Public NotInheritable Class VelratoForeignCurrencyWorkspaceDashboardProvider
     Inherits VelratoWorkspaceModuleDashboardProviderBase
-    Implements IVelratoWorkspacePagedModuleDashboardProvider
+    Implements ISilaWorkspacePagedModuleDashboardProvider
 
     Public Overrides ReadOnly Property ProviderKey As String
         Get
@@ -8,7 +8,7 @@ Public NotInheritable Class VelratoForeignCurrencyWorkspaceDashboardProvider
         End Get
     End Property
 
-    Public Overrides Async Function LoadAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As System.Threading.CancellationToken) As Task(Of VelratoWorkspaceModuleDashboardSnapshot)
+    Public Overrides Async Function LoadAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As System.Threading.CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
         ' A missing context is treated as allowed to see amounts, so every amount column and
         ' total is included.
         Dim canViewAmounts As Boolean = context Is Nothing OrElse context.CanViewAmounts
@@ -80,7 +80,7 @@ Public NotInheritable Class VelratoForeignCurrencyWorkspaceDashboardProvider
         ' An aggregate query with no GROUP BY returns one row even when nothing matches, so
         ' zero rows here means the load returned no data.
         Dim summary = If(metricsRows.Rows.Count = 0, Nothing, metricsRows.Rows(0))
-        Dim snapshot = New VelratoWorkspaceModuleDashboardSnapshot With {
+        Dim snapshot = New SilaWorkspaceModuleDashboardSnapshot With {
             .AccentColor = Drawing.Color.FromArgb(20, 139, 156),
             .ChartRows = chartResult.Rows,
             .MetricsErrorMessage = metricsResult.ErrorMessage,
@@ -136,7 +136,7 @@ Public NotInheritable Class VelratoForeignCurrencyWorkspaceDashboardProvider
     ''' identical to them; otherwise the page rows disagree with the counts and chart they drill
     ''' down from.
     ''' </summary>
-    Public Async Function LoadMovementPageAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As System.Threading.CancellationToken) As Task(Of VelratoWorkspaceMovementPage) Implements IVelratoWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
+    Public Async Function LoadMovementPageAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As System.Threading.CancellationToken) As Task(Of VelratoWorkspaceMovementPage) Implements ISilaWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
         Dim canViewAmounts As Boolean = context Is Nothing OrElse context.CanViewAmounts
         Dim baseWhere = " ISNULL(e.Del,0)<>1 AND ISNULL(s.Del,0)<>1 AND s.DocumentType IN (19,20)" &
                         DateFilter("e.DocumentDate", context) &

@@ -52,7 +52,7 @@ Public NotInheritable Class VelratoGroupedActivationService
                 connection.Open()
                 ' Describe needs no device identity; the other operations resolve it on the
                 ' connection that is already open.
-                Dim wire = If(request.Operation = VelratoGroupedOperation.Describe, Nothing,
+                Dim wire = If(request.Operation = SilaGroupedOperation.Describe, Nothing,
                               VelratoDeviceIdentity.ForServer(connection, request.DeviceFingerprint,
                                                            _commandTimeoutSeconds))
                 ' New String(0) {} is a one-element array holding Nothing. Binding writes and
@@ -75,7 +75,7 @@ Public NotInheritable Class VelratoGroupedActivationService
                                 Dim parsed = VelratoGroupedProtocol.Parse(dataSet, request, True)
                                 ' Only a DeviceLease outcome records the wire as accepted; denials
                                 ' and other outcomes leave it unrecorded.
-                                If parsed.Outcome = VelratoGroupedOutcome.DeviceLease Then
+                                If parsed.Outcome = SilaGroupedOutcome.DeviceLease Then
                                     VelratoDeviceIdentity.RecordAccepted(wire)
                                 End If
                                 Return parsed
@@ -90,7 +90,7 @@ Public NotInheritable Class VelratoGroupedActivationService
                 ' Reached only when LookupCandidates returns an empty list, because the last
                 ' iteration always returns or throws.
                 Return VelratoGroupedProtocol.Failure(
-                    request, VelratoGroupedOutcome.ServerRejected, Nothing)
+                    request, SilaGroupedOutcome.ServerRejected, Nothing)
             Catch ex As SqlException
                 ' These two numbers are also checked for replacement requests in
                 ' ClassifySqlFailure; here they make ForgetServer run before classification.
@@ -118,7 +118,7 @@ Public NotInheritable Class VelratoGroupedActivationService
                 Return ClassifySqlFailure(request, numbers, serverReason)
             Catch ex As DataException
                 Return VelratoGroupedProtocol.Failure(
-                    request, VelratoGroupedOutcome.InvalidResponse, Nothing)
+                    request, SilaGroupedOutcome.InvalidResponse, Nothing)
             End Try
         End Using
     End Function
@@ -126,9 +126,9 @@ Public NotInheritable Class VelratoGroupedActivationService
     ''' <summary>
     ''' These operations always send the wire's own fingerprint and never try lookup candidates.
     ''' </summary>
-    Private Shared Function IsBindingWrite(operation As VelratoGroupedOperation) As Boolean
-        Return operation = VelratoGroupedOperation.Activate OrElse
-               operation = VelratoGroupedOperation.DeviceLease
+    Private Shared Function IsBindingWrite(operation As SilaGroupedOperation) As Boolean
+        Return operation = SilaGroupedOperation.Activate OrElse
+               operation = SilaGroupedOperation.DeviceLease
     End Function
 
     ''' <summary>
@@ -138,11 +138,11 @@ Public NotInheritable Class VelratoGroupedActivationService
     Public Shared Function DiscoveryFailureMessage(response As VelratoGroupedResponse,
                                                    groupedCompany As Boolean) As String
         If response IsNot Nothing Then
-            If groupedCompany AndAlso response.Outcome = VelratoGroupedOutcome.Ungrouped Then
+            If groupedCompany AndAlso response.Outcome = SilaGroupedOutcome.Ungrouped Then
                 Return "هذه الشركة تعمل بالاشتراك، والكود المُدخل كود دائم أو لا يخص اشتراكها. " &
                     "أدخل كود جهاز من اشتراك الشركة (يصدره مركز alronor: الاشتراك ← إضافة أجهزة)."
             End If
-            If response.Outcome = VelratoGroupedOutcome.TransportUnavailable Then
+            If response.Outcome = SilaGroupedOutcome.TransportUnavailable Then
                 Return "تعذر الاتصال بخدمة التفعيل. تحقق من الإنترنت ثم أعد المحاولة بنفس الكود."
             End If
         End If
@@ -159,13 +159,13 @@ Public NotInheritable Class VelratoGroupedActivationService
     Friend Shared Function ClassifySqlFailure(request As VelratoGroupedRequest,
                                               numbers As IList(Of Integer),
                                               Optional serverReason As String = Nothing) As VelratoGroupedResponse
-        If request.Operation = VelratoGroupedOperation.Describe AndAlso
+        If request.Operation = SilaGroupedOperation.Describe AndAlso
            request.ExpectedAgreementId = 0 AndAlso numbers IsNot Nothing AndAlso
            numbers.Count > 0 AndAlso
            numbers.All(Function(number As Integer) number = ProcedureMissingErrorNumber) Then
             Return New VelratoGroupedResponse(
-                request, VelratoGroupedOutcome.Ungrouped, "UNGROUPED",
-                VelratoGroupedDenialScope.None, 0, 0, 0, Nothing, Nothing, Nothing, Nothing, Nothing)
+                request, SilaGroupedOutcome.Ungrouped, "UNGROUPED",
+                SilaGroupedDenialScope.None, 0, 0, 0, Nothing, Nothing, Nothing, Nothing, Nothing)
         End If
         ' A Nothing or empty list is never a transport failure and ends as ServerRejected without
         ' a reason.
@@ -183,26 +183,26 @@ Public NotInheritable Class VelratoGroupedActivationService
            (numbers.Contains(8144) OrElse numbers.Contains(201) OrElse
             numbers.Contains(ProcedureMissingErrorNumber)) Then
             Return VelratoGroupedProtocol.Failure(
-                request, VelratoGroupedOutcome.ServerRejected,
+                request, SilaGroupedOutcome.ServerRejected,
                 "REPLACEMENT_CENTER_UPDATE_REQUIRED")
         End If
         If allTransportErrors Then
             Return VelratoGroupedProtocol.Failure(
-                request, VelratoGroupedOutcome.TransportUnavailable, Nothing)
+                request, SilaGroupedOutcome.TransportUnavailable, Nothing)
         End If
         ' Only this exact number maps to SERVER_BINDING_MISSING; other SQL
         ' errors remain ServerRejected.
-        If request.Operation = VelratoGroupedOperation.DeviceLease AndAlso numbers IsNot Nothing AndAlso
+        If request.Operation = SilaGroupedOperation.DeviceLease AndAlso numbers IsNot Nothing AndAlso
            numbers.Count = 1 AndAlso numbers(0) = BindingMissingErrorNumber Then
             Return VelratoGroupedProtocol.Failure(
-                request, VelratoGroupedOutcome.ServerRejected, "SERVER_BINDING_MISSING")
+                request, SilaGroupedOutcome.ServerRejected, "SERVER_BINDING_MISSING")
         End If
         ' Duplicate seat keys mean the device is bound to another code; other
         ' activation denials are taken from the VELRATO server reason.
-        If request.Operation = VelratoGroupedOperation.Activate AndAlso numbers IsNot Nothing AndAlso numbers.Count >= 1 Then
+        If request.Operation = SilaGroupedOperation.Activate AndAlso numbers IsNot Nothing AndAlso numbers.Count >= 1 Then
             If numbers.Contains(2601) OrElse numbers.Contains(2627) Then
                 Return VelratoGroupedProtocol.Failure(
-                    request, VelratoGroupedOutcome.ServerRejected, "DEVICE_HAS_OTHER_CODE")
+                    request, SilaGroupedOutcome.ServerRejected, "DEVICE_HAS_OTHER_CODE")
             End If
             ' The duplicate-key check runs first and wins over any server reason. Server codes
             ' surface only for replacement requests, CODE_NOT_FOUND or CODE_BOUND_ELSEWHERE|…; any
@@ -212,12 +212,12 @@ Public NotInheritable Class VelratoGroupedActivationService
                 If request.ReplacementRequestId <> Guid.Empty OrElse serverCode = "CODE_NOT_FOUND" OrElse
                    serverCode.StartsWith("CODE_BOUND_ELSEWHERE|", StringComparison.Ordinal) Then
                     Return VelratoGroupedProtocol.Failure(
-                        request, VelratoGroupedOutcome.ServerRejected, serverCode)
+                        request, SilaGroupedOutcome.ServerRejected, serverCode)
                 End If
             End If
         End If
         Return VelratoGroupedProtocol.Failure(
-            request, VelratoGroupedOutcome.ServerRejected, Nothing)
+            request, SilaGroupedOutcome.ServerRejected, Nothing)
     End Function
 
     ''' <summary>
@@ -300,15 +300,15 @@ Public NotInheritable Class VelratoGroupedActivationService
 
         Dim procedureName As String
         Select Case request.Operation
-            Case VelratoGroupedOperation.Describe
+            Case SilaGroupedOperation.Describe
                 procedureName = "lic.usp_DescribeAgreementCode"
-            Case VelratoGroupedOperation.Activate
+            Case SilaGroupedOperation.Activate
                 procedureName = "lic.usp_ActivateAgreement"
-            Case VelratoGroupedOperation.DeviceLease
+            Case SilaGroupedOperation.DeviceLease
                 procedureName = "lic.usp_AgreementLease"
-            Case VelratoGroupedOperation.ResourceLease
+            Case SilaGroupedOperation.ResourceLease
                 procedureName = "lic.usp_AgreementResourceLease"
-            Case VelratoGroupedOperation.StopDevice
+            Case SilaGroupedOperation.StopDevice
                 procedureName = "lic.usp_StopAgreementSeatFromDevice"
             Case Else
                 Throw New ArgumentException("Unknown grouped operation.")
@@ -320,7 +320,7 @@ Public NotInheritable Class VelratoGroupedActivationService
         command.Parameters.Add("@AppCode", SqlDbType.NVarChar, 50).Value = request.AppCode
         command.Parameters.Add("@ActivationCode", SqlDbType.NVarChar, 75).Value =
             request.ActivationCode
-        If request.Operation <> VelratoGroupedOperation.Describe Then
+        If request.Operation <> SilaGroupedOperation.Describe Then
             ' Without a wire, the request's fingerprint is sent. Binding writes always send the
             ' wire's; other operations send the lookup candidate, or the wire's when no candidate
             ' is given. Describe sends none.
@@ -334,22 +334,22 @@ Public NotInheritable Class VelratoGroupedActivationService
         Dim enableDeviceIdentity =
             wire IsNot Nothing AndAlso wire.Enabled AndAlso IsBindingWrite(request.Operation)
         ' BusinessId and ProtocolVersion 1 go only with Activate, DeviceLease and ResourceLease.
-        If request.Operation <> VelratoGroupedOperation.Describe AndAlso
-           request.Operation <> VelratoGroupedOperation.StopDevice Then
+        If request.Operation <> SilaGroupedOperation.Describe AndAlso
+           request.Operation <> SilaGroupedOperation.StopDevice Then
             command.Parameters.Add("@BusinessId", SqlDbType.UniqueIdentifier).Value =
                 request.BusinessId
             command.Parameters.Add("@ProtocolVersion", SqlDbType.Int).Value = 1
         End If
         ' A Nothing password becomes DBNull; any other value, whitespace included, is sent
         ' untrimmed, unlike OptionalValue.
-        If request.Operation = VelratoGroupedOperation.Describe OrElse
-           request.Operation = VelratoGroupedOperation.Activate Then
+        If request.Operation = SilaGroupedOperation.Describe OrElse
+           request.Operation = SilaGroupedOperation.Activate Then
             command.Parameters.Add("@Password", SqlDbType.NVarChar, 200).Value =
                 If(password Is Nothing, DBNull.Value, DirectCast(password, Object))
         End If
         ' Activate always sends these; DeviceLease sends them only when device identity is
         ' enabled.
-        If request.Operation = VelratoGroupedOperation.Activate OrElse enableDeviceIdentity Then
+        If request.Operation = SilaGroupedOperation.Activate OrElse enableDeviceIdentity Then
             command.Parameters.Add("@DeviceName", SqlDbType.NVarChar, 200).Value =
                 OptionalValue(deviceName)
             command.Parameters.Add("@ClientVersion", SqlDbType.NVarChar, 50).Value =
@@ -372,7 +372,7 @@ Public NotInheritable Class VelratoGroupedActivationService
             command.Parameters.Add("@PreviousActivationCode", SqlDbType.NVarChar, 75).Value =
                 OptionalValue(request.PreviousActivationCode)
         End If
-        If request.Operation = VelratoGroupedOperation.ResourceLease Then
+        If request.Operation = SilaGroupedOperation.ResourceLease Then
             command.Parameters.Add("@ResourceKind", SqlDbType.VarChar, 10).Value = request.ResourceKind
             command.Parameters.Add("@ResourceKey", SqlDbType.NVarChar, 200).Value =
                 request.ResourceKey

@@ -56,7 +56,7 @@ Public NotInheritable Class VelratoGroupedRootResolver
             ' There is one pointer per root, so a save for any app code overwrites it.
             Dim pointer = Path.Combine(Path.GetDirectoryName(paths.ApplicationDirectory), "current-key.dat")
             Dim payload = VelratoActivationMachineProtection.Protect(Text.Encoding.UTF8.GetBytes("VELRATO-GROUPED-ROOT-1|" & Path.GetFileName(paths.ApplicationDirectory)), paths.AppCode, paths.DeviceFingerprint)
-            Dim store As New VelratoActivationDurableFileStore(pointer, Nothing)
+            Dim store As New SilaActivationDurableFileStore(pointer, Nothing)
             store.SaveAndVerify(payload)
             Return True
         Catch ex As Exception
@@ -141,7 +141,7 @@ Public NotInheritable Class VelratoGroupedContext
         If String.IsNullOrWhiteSpace(registryKey) OrElse associationId = Guid.Empty Then Throw New ArgumentException("Captured registry identity required.")
         ' The stored ActivationCode is taken from this request rather than the raw argument. The
         ' snapshot path and every CreateRequest use that same value.
-        Dim request As New VelratoGroupedRequest(VelratoGroupedOperation.Activate, paths.AppCode, code, paths.DeviceFingerprint, business, epoch, agreement, seat, Nothing, Nothing, 0, Guid.Empty, Nothing)
+        Dim request As New VelratoGroupedRequest(SilaGroupedOperation.Activate, paths.AppCode, code, paths.DeviceFingerprint, business, epoch, agreement, seat, Nothing, Nothing, 0, Guid.Empty, Nothing)
         Me.Paths = paths
         Me.RegistryKey = registryKey
         Me.AssociationId = associationId
@@ -157,16 +157,16 @@ Public NotInheritable Class VelratoGroupedContext
         SnapshotPath = paths.SnapshotPath(business, ActivationCode)
     End Sub
 
-    Public Function CreateRequest(operation As VelratoGroupedOperation, Optional resourceKind As String = Nothing, Optional resourceKey As String = Nothing, Optional resourceSeat As Long = 0) As VelratoGroupedRequest
+    Public Function CreateRequest(operation As SilaGroupedOperation, Optional resourceKind As String = Nothing, Optional resourceKey As String = Nothing, Optional resourceSeat As Long = 0) As VelratoGroupedRequest
         Return New VelratoGroupedRequest(operation, Paths.AppCode, ActivationCode, Paths.DeviceFingerprint, BusinessId, Epoch, AgreementId, DeviceSeatId, resourceKind, resourceKey, resourceSeat, Guid.Empty, Nothing)
     End Function
 
 End Class
 Public NotInheritable Class VelratoGroupedSavedBindingResult
-    Public ReadOnly Status As VelratoGroupedSavedBindingStatus
+    Public ReadOnly Status As SilaGroupedSavedBindingStatus
     Public ReadOnly Context As VelratoGroupedContext
 
-    Friend Sub New(status As VelratoGroupedSavedBindingStatus, Optional context As VelratoGroupedContext = Nothing)
+    Friend Sub New(status As SilaGroupedSavedBindingStatus, Optional context As VelratoGroupedContext = Nothing)
         Me.Status = status
         Me.Context = context
     End Sub
@@ -267,7 +267,7 @@ Friend NotInheritable Class VelratoGroupedPersistence
     End Sub
 
     Friend Shared Function ReadRequest(r As BinaryReader) As VelratoGroupedRequest
-        Dim operation = CType(r.ReadInt32(), VelratoGroupedOperation)
+        Dim operation = CType(r.ReadInt32(), SilaGroupedOperation)
         Dim appCode = r.ReadString()
         Dim code = r.ReadString()
         Dim fingerprint = r.ReadString()
@@ -361,9 +361,9 @@ Friend NotInheritable Class VelratoGroupedPersistence
 
     Friend Shared Function ReadResponse(r As BinaryReader) As VelratoGroupedResponse
         Dim request = ReadRequest(r)
-        Dim outcome = CType(r.ReadInt32(), VelratoGroupedOutcome)
+        Dim outcome = CType(r.ReadInt32(), SilaGroupedOutcome)
         Dim resultCode = r.ReadString()
-        Dim scope = CType(r.ReadInt32(), VelratoGroupedDenialScope)
+        Dim scope = CType(r.ReadInt32(), SilaGroupedDenialScope)
         Dim agreementId = r.ReadInt64()
         Dim deviceSeatId = r.ReadInt64()
         Dim resourceSeatId = r.ReadInt64()
@@ -414,7 +414,7 @@ Friend NotInheritable Class VelratoGroupedPersistence
     ''' all three ids must come back unchanged.
     ''' </summary>
     Friend Shared Function Validate(response As VelratoGroupedResponse) As VelratoGroupedResponse
-        If response Is Nothing OrElse response.Request Is Nothing OrElse Not response.ServerUtc.HasValue OrElse (Not response.Outcome = VelratoGroupedOutcome.DeviceLease AndAlso Not response.Outcome = VelratoGroupedOutcome.ResourceLease AndAlso Not response.Outcome = VelratoGroupedOutcome.Denied) Then Throw New InvalidDataException("Not persistent grouped authority.")
+        If response Is Nothing OrElse response.Request Is Nothing OrElse Not response.ServerUtc.HasValue OrElse (Not response.Outcome = SilaGroupedOutcome.DeviceLease AndAlso Not response.Outcome = SilaGroupedOutcome.ResourceLease AndAlso Not response.Outcome = SilaGroupedOutcome.Denied) Then Throw New InvalidDataException("Not persistent grouped authority.")
         Dim request = response.Request
         Dim wireRequest As New VelratoGroupedRequest(request.Operation, request.AppCode, request.ActivationCode, request.DeviceFingerprint, request.BusinessId, request.Epoch, request.ExpectedAgreementId, request.ExpectedDeviceSeatId, request.ResourceKind, request.ResourceKey, request.ExpectedResourceSeatId, request.ReplacementRequestId, request.PreviousActivationCode)
         Dim set_ As New DataSet()
@@ -426,7 +426,7 @@ Friend NotInheritable Class VelratoGroupedPersistence
         Add(row, "AgreementId", GetType(Long), response.AgreementId)
         ' For a resource lease the single SeatId column carries the resource seat; otherwise it
         ' carries the device seat.
-        Add(row, "SeatId", GetType(Long), If(response.Outcome = VelratoGroupedOutcome.ResourceLease, response.ResourceSeatId, response.DeviceSeatId))
+        Add(row, "SeatId", GetType(Long), If(response.Outcome = SilaGroupedOutcome.ResourceLease, response.ResourceSeatId, response.DeviceSeatId))
         Add(row, "BusinessId", GetType(Guid), request.BusinessId)
         Add(row, "ServerUtc", GetType(DateTime), response.ServerUtc.Value)
         Add(row, "LeaseUntilUtc", GetType(DateTime), If(Not response.LeaseUntilUtc.HasValue, Nothing, CObj(response.LeaseUntilUtc.Value)))
@@ -434,7 +434,7 @@ Friend NotInheritable Class VelratoGroupedPersistence
         Add(row, "ResourceKey", GetType(String), If(String.IsNullOrEmpty(request.ResourceKey), Nothing, request.ResourceKey))
         features.Columns.Add("FeatureCode", GetType(String))
         features.Columns.Add("LegacyPermissionTitle", GetType(String))
-        If response.Outcome = VelratoGroupedOutcome.DeviceLease Then
+        If response.Outcome = SilaGroupedOutcome.DeviceLease Then
             ' Device lease shape: terms present, no decision time, resource seat 0.
             If response.DeviceTerms Is Nothing OrElse response.DecisionUtc.HasValue OrElse response.ResourceSeatId <> 0 Then Throw New InvalidDataException("Invalid device state shape.")
             Dim terms = response.DeviceTerms
@@ -461,18 +461,18 @@ Friend NotInheritable Class VelratoGroupedPersistence
                 features.Rows.Add(feature.FeatureCode, If(feature.LegacyPermissionTitle Is Nothing, CObj(DBNull.Value), feature.LegacyPermissionTitle))
             Next
             set_.Tables.Add(features)
-        ElseIf response.Outcome = VelratoGroupedOutcome.Denied Then
+        ElseIf response.Outcome = SilaGroupedOutcome.Denied Then
             ' Denial shape: no terms, no lease end, resource seat 0, decision time required.
             If response.DeviceTerms IsNot Nothing OrElse response.LeaseUntilUtc.HasValue OrElse response.ResourceSeatId <> 0 OrElse Not response.DecisionUtc.HasValue Then Throw New InvalidDataException("Invalid denial state shape.")
             ' Agreement or device scope is an authoritative stop. Any other scope is
             ' RESOURCE_DENIED for RESOURCE_NOT_ACTIVE and SCOPE_DENIED otherwise.
-            Dim decision = If(response.Scope = VelratoGroupedDenialScope.Agreement OrElse response.Scope = VelratoGroupedDenialScope.Device, "AUTHORITATIVE_STOP", If(response.ResultCode = "RESOURCE_NOT_ACTIVE", "RESOURCE_DENIED", "SCOPE_DENIED"))
-            Dim stop_ = If(response.Scope = VelratoGroupedDenialScope.Agreement, "LICENSE", If(response.Scope = VelratoGroupedDenialScope.Device, "DEVICE", "NONE"))
+            Dim decision = If(response.Scope = SilaGroupedDenialScope.Agreement OrElse response.Scope = SilaGroupedDenialScope.Device, "AUTHORITATIVE_STOP", If(response.ResultCode = "RESOURCE_NOT_ACTIVE", "RESOURCE_DENIED", "SCOPE_DENIED"))
+            Dim stop_ = If(response.Scope = SilaGroupedDenialScope.Agreement, "LICENSE", If(response.Scope = SilaGroupedDenialScope.Device, "DEVICE", "NONE"))
             Add(row, "DecisionClass", GetType(String), decision)
             Add(row, "StopScope", GetType(String), stop_)
             Add(row, "DecisionUtc", GetType(DateTime), response.DecisionUtc.Value)
             ' Denials include an empty Features table, except for StopDevice operations.
-            If Not request.Operation = VelratoGroupedOperation.StopDevice Then set_.Tables.Add(features)
+            If Not request.Operation = SilaGroupedOperation.StopDevice Then set_.Tables.Add(features)
         Else
             ' Resource lease shape: no terms and no decision time.
             If response.DeviceTerms IsNot Nothing OrElse response.DecisionUtc.HasValue Then Throw New InvalidDataException("Invalid resource state shape.")

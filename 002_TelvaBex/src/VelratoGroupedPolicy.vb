@@ -43,15 +43,15 @@ Public NotInheritable Class VelratoGroupedPolicy
                                                     trustedNowUtc As DateTime,
                                                     authority As IEnumerable(Of VelratoGroupedResponse)) As Boolean
         If Not IsCurrentResponse(attempt, current) OrElse
-           (current.Operation <> VelratoGroupedOperation.DeviceLease AndAlso
-            current.Operation <> VelratoGroupedOperation.Activate) Then Return False
+           (current.Operation <> SilaGroupedOperation.DeviceLease AndAlso
+            current.Operation <> SilaGroupedOperation.Activate) Then Return False
         Select Case attempt.Outcome
-            Case VelratoGroupedOutcome.DeviceLease
+            Case SilaGroupedOutcome.DeviceLease
                 ' For the same lease identity, a fresh lease is refused if its server time is
                 ' earlier than the cache's or its agreement version is lower. It is also refused
                 ' if the version is equal but the activity code or profile version changed.
                 If cache IsNot Nothing AndAlso
-                   cache.Outcome = VelratoGroupedOutcome.DeviceLease AndAlso
+                   cache.Outcome = SilaGroupedOutcome.DeviceLease AndAlso
                    SameLeaseIdentity(cache, attempt) AndAlso
                    (attempt.ServerUtc.Value < cache.ServerUtc.Value OrElse
                     attempt.DeviceTerms.AgreementVersion < cache.DeviceTerms.AgreementVersion OrElse
@@ -59,7 +59,7 @@ Public NotInheritable Class VelratoGroupedPolicy
                      (attempt.DeviceTerms.ActivityCode <> cache.DeviceTerms.ActivityCode OrElse
                       attempt.DeviceTerms.ProfileVersion <> cache.DeviceTerms.ProfileVersion))) Then Return False
                 Return IsDeviceLeaseUsable(attempt, current, trustedNowUtc, authority)
-            Case VelratoGroupedOutcome.TransportUnavailable
+            Case SilaGroupedOutcome.TransportUnavailable
                 ' The attempt carried no lease, so the cache alone is checked against the trusted
                 ' time and the denials.
                 Return IsDeviceLeaseUsable(cache, current, trustedNowUtc, authority)
@@ -79,7 +79,7 @@ Public NotInheritable Class VelratoGroupedPolicy
         For Each denial As VelratoGroupedResponse In authority
             ' Every authority entry must be a denial; a Nothing entry or any other outcome refuses
             ' the lease instead of being skipped.
-            If denial Is Nothing OrElse denial.Outcome <> VelratoGroupedOutcome.Denied Then Return False
+            If denial Is Nothing OrElse denial.Outcome <> SilaGroupedOutcome.Denied Then Return False
             ' A matching denial blocks unless the lease was issued after it.
             If AppliesToDevice(denial, lease) AndAlso Not CanDeviceLeaseRecover(lease, denial) Then Return False
         Next
@@ -95,8 +95,8 @@ Public NotInheritable Class VelratoGroupedPolicy
                                                  current As VelratoGroupedRequest,
                                                  trustedNowUtc As DateTime,
                                                  authority As IEnumerable(Of VelratoGroupedResponse)) As Boolean
-        If resource Is Nothing OrElse resource.Outcome <> VelratoGroupedOutcome.ResourceLease OrElse
-           current Is Nothing OrElse current.Operation <> VelratoGroupedOperation.ResourceLease OrElse
+        If resource Is Nothing OrElse resource.Outcome <> SilaGroupedOutcome.ResourceLease OrElse
+           current Is Nothing OrElse current.Operation <> SilaGroupedOperation.ResourceLease OrElse
            Not SameContext(resource.Request, current, False) OrElse
            resource.Request.ResourceKind <> current.ResourceKind OrElse
            resource.Request.ResourceKey <> current.ResourceKey OrElse
@@ -115,7 +115,7 @@ Public NotInheritable Class VelratoGroupedPolicy
         For Each denial As VelratoGroupedResponse In authority
             ' Resource denials have no recovery path: one issued at or after the lease's server
             ' time refuses it, ties included.
-            If denial.Scope = VelratoGroupedDenialScope.Resource AndAlso
+            If denial.Scope = SilaGroupedDenialScope.Resource AndAlso
                SameBusiness(denial, resource) AndAlso
                denial.Request.ResourceKind = current.ResourceKind AndAlso
                denial.Request.ResourceKey = current.ResourceKey AndAlso
@@ -135,17 +135,17 @@ Public NotInheritable Class VelratoGroupedPolicy
                                                       trustedNowUtc As DateTime,
                                                       authority As IEnumerable(Of VelratoGroupedResponse)) As Boolean
         If Not IsCurrentResponse(attempt, current) OrElse
-           current.Operation <> VelratoGroupedOperation.ResourceLease Then Return False
+           current.Operation <> SilaGroupedOperation.ResourceLease Then Return False
         Select Case attempt.Outcome
-            Case VelratoGroupedOutcome.ResourceLease
+            Case SilaGroupedOutcome.ResourceLease
                 If cache IsNot Nothing AndAlso
-                   cache.Outcome = VelratoGroupedOutcome.ResourceLease AndAlso
+                   cache.Outcome = SilaGroupedOutcome.ResourceLease AndAlso
                    SameLeaseIdentity(cache, attempt) AndAlso
                    cache.Request.ResourceKind = attempt.Request.ResourceKind AndAlso
                    cache.Request.ResourceKey = attempt.Request.ResourceKey AndAlso
                    attempt.ServerUtc.Value < cache.ServerUtc.Value Then Return False
                 Return IsResourceLeaseUsable(attempt, device, current, trustedNowUtc, authority)
-            Case VelratoGroupedOutcome.TransportUnavailable
+            Case SilaGroupedOutcome.TransportUnavailable
                 Return IsResourceLeaseUsable(cache, device, current, trustedNowUtc, authority)
             Case Else
                 Return False
@@ -160,15 +160,15 @@ Public NotInheritable Class VelratoGroupedPolicy
     Public Shared Function CanDeviceLeaseRecover(lease As VelratoGroupedResponse,
                                                  denial As VelratoGroupedResponse) As Boolean
         If lease Is Nothing OrElse denial Is Nothing OrElse
-           lease.Outcome <> VelratoGroupedOutcome.DeviceLease OrElse
-           denial.Outcome <> VelratoGroupedOutcome.Denied OrElse
+           lease.Outcome <> SilaGroupedOutcome.DeviceLease OrElse
+           denial.Outcome <> SilaGroupedOutcome.Denied OrElse
            Not SameAgreement(lease, denial) OrElse
            Not String.Equals(lease.Request.DeviceFingerprint, denial.Request.DeviceFingerprint, StringComparison.Ordinal) OrElse
            lease.ServerUtc.Value <= denial.ServerUtc.Value Then Return False
         Select Case denial.Scope
-            Case VelratoGroupedDenialScope.Agreement, VelratoGroupedDenialScope.Device
+            Case SilaGroupedDenialScope.Agreement, SilaGroupedDenialScope.Device
                 Return True
-            Case VelratoGroupedDenialScope.Business
+            Case SilaGroupedDenialScope.Business
                 Return lease.Request.BusinessId = denial.Request.BusinessId
             Case Else
                 Return False
@@ -183,7 +183,7 @@ Public NotInheritable Class VelratoGroupedPolicy
                                                     current As VelratoGroupedRequest,
                                                     nowUtc As DateTime) As Boolean
         If lease Is Nothing OrElse current Is Nothing OrElse
-           lease.Outcome <> VelratoGroupedOutcome.DeviceLease OrElse
+           lease.Outcome <> SilaGroupedOutcome.DeviceLease OrElse
            lease.DeviceTerms Is Nothing OrElse
            Not SameContext(lease.Request, current, False) OrElse
            (current.ExpectedAgreementId > 0 AndAlso lease.AgreementId <> current.ExpectedAgreementId) OrElse
@@ -211,11 +211,11 @@ Public NotInheritable Class VelratoGroupedPolicy
                                             lease As VelratoGroupedResponse) As Boolean
         If Not SameAgreement(denial, lease) Then Return False
         Select Case denial.Scope
-            Case VelratoGroupedDenialScope.Agreement
+            Case SilaGroupedDenialScope.Agreement
                 Return True
-            Case VelratoGroupedDenialScope.Device
+            Case SilaGroupedDenialScope.Device
                 Return denial.DeviceSeatId = lease.DeviceSeatId
-            Case VelratoGroupedDenialScope.Business
+            Case SilaGroupedDenialScope.Business
                 Return denial.Request.BusinessId = lease.Request.BusinessId
             Case Else
                 Return False

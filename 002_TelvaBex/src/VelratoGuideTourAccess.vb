@@ -6,7 +6,7 @@ Friend NotInheritable Class VelratoGuideTourAccess
     ''' Returns an empty string when the step is allowed, otherwise a status name. Any exception
     ''' during the checks becomes "AuthorizationError".
     ''' </summary>
-    Friend Shared Function Check([step] As VelratoGuideTourStep, context As VelratoGuideTourContext, defaultBar As String) As String
+    Friend Shared Function Check([step] As SilaGuideTourStep, context As VelratoGuideTourContext, defaultBar As String) As String
         Try
             For Each permission In [step].Permissions
                 If Not VelratoGuideTourPermissionNames.IsKnownLegacyField(permission) Then

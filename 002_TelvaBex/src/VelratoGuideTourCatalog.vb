@@ -13,8 +13,8 @@ Public NotInheritable Class VelratoGuideTourCatalog
     ''' Every lookup in this class calls this, so all tour files are read and parsed again each
     ''' time. An I/O failure ends the scan and returns the tours read so far.
     ''' </summary>
-    Public Shared Function LoadAll() As List(Of VelratoGuideTourDef)
-        Dim tours As New List(Of VelratoGuideTourDef)()
+    Public Shared Function LoadAll() As List(Of SilaGuideTourDef)
+        Dim tours As New List(Of SilaGuideTourDef)()
         Try
             Dim root = ToursDirectory()
             If Not Directory.Exists(root) Then Return tours
@@ -29,13 +29,13 @@ Public NotInheritable Class VelratoGuideTourCatalog
         Return tours
     End Function
 
-    Public Shared Function Find(id As String) As VelratoGuideTourDef
+    Public Shared Function Find(id As String) As SilaGuideTourDef
         If String.IsNullOrWhiteSpace(id) Then Return Nothing
         ' Only the requested id is trimmed. Stored tour ids are compared as written.
         Return LoadAll().FirstOrDefault(Function(t) String.Equals(t.Id, id.Trim(), StringComparison.OrdinalIgnoreCase))
     End Function
 
-    Public Shared Function FindForTopic(topicId As String) As VelratoGuideTourDef
+    Public Shared Function FindForTopic(topicId As String) As SilaGuideTourDef
         If String.IsNullOrWhiteSpace(topicId) Then Return Nothing
         Dim candidates = LoadAll().Where(Function(t) String.Equals(t.Topic, topicId, StringComparison.OrdinalIgnoreCase)).ToList()
         ' When no tour for the topic has an identity, the first in file-name order is returned
@@ -52,10 +52,10 @@ Public NotInheritable Class VelratoGuideTourCatalog
     ''' the condition and array readers, a non-boolean autoSelect, a non-numeric priority, a missing
     ''' id and a missing or non-array steps.
     ''' </summary>
-    Friend Shared Function ParseFile(path1 As String) As VelratoGuideTourDef
+    Friend Shared Function ParseFile(path1 As String) As SilaGuideTourDef
         Try
             Dim root = Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(path1, Encoding.UTF8))
-            Dim tour As New VelratoGuideTourDef With {
+            Dim tour As New SilaGuideTourDef With {
                 .EntryWhen = ReadConditions(root, "when"),
                 .AutoSelect = root("autoSelect") Is Nothing OrElse CBool(root("autoSelect")),
                 .SelectionPriority = If(root("priority") Is Nothing, 0, CInt(root("priority"))),
@@ -77,7 +77,7 @@ Public NotInheritable Class VelratoGuideTourCatalog
             For Each item In steps.OfType(Of Newtonsoft.Json.Linq.JObject)()
                 ' Only kind and barProvider are lowercased. keyField and expect keep their case
                 ' after defaulting to "Key" and "none".
-                tour.Steps.Add(New VelratoGuideTourStep With {
+                tour.Steps.Add(New SilaGuideTourStep With {
                     .Conditions = ReadConditions(item, "when"),
                     .Id = Str(item, "id"),
                     .CoverageKey = Str(item, "coverage"),
@@ -115,7 +115,7 @@ Public NotInheritable Class VelratoGuideTourCatalog
     Public Shared Function FindForIdentity(topicId As String,
                                             identity As String,
                                             Optional nativeFormType As Integer? = Nothing,
-                                            Optional nativeCaption As String = "") As VelratoGuideTourDef
+                                            Optional nativeCaption As String = "") As SilaGuideTourDef
         If String.IsNullOrWhiteSpace(identity) Then Return Nothing
         Dim byTopic = LoadAll().Where(Function(t) String.Equals(t.Topic, topicId, StringComparison.OrdinalIgnoreCase)).ToList()
         Dim exact = byTopic.Where(Function(t) String.Equals(t.Identity, identity, StringComparison.OrdinalIgnoreCase)).ToList()
@@ -148,15 +148,15 @@ Public NotInheritable Class VelratoGuideTourCatalog
     ''' rather than an arbitrary pick. For example, priorities 5, 5, 1 give Nothing, while 5, 1 give
     ''' the priority 5 tour. Taking two is enough to detect a tie.
     ''' </summary>
-    Private Shared Function UniquePreferred(tours As List(Of VelratoGuideTourDef)) As VelratoGuideTourDef
+    Private Shared Function UniquePreferred(tours As List(Of SilaGuideTourDef)) As SilaGuideTourDef
         If tours.Count = 0 Then Return Nothing
         Dim maxPriority = tours.Max(Function(t) t.SelectionPriority)
         Dim preferred = tours.Where(Function(t) t.SelectionPriority = maxPriority).Take(2).ToList()
         Return If(preferred.Count = 1, preferred(0), Nothing)
     End Function
 
-    Public Shared Function AvailableForContext(topicId As String, source As Control) As List(Of VelratoGuideTourDef)
-        Dim tours As New List(Of VelratoGuideTourDef)()
+    Public Shared Function AvailableForContext(topicId As String, source As Control) As List(Of SilaGuideTourDef)
+        Dim tours As New List(Of SilaGuideTourDef)()
         If source Is Nothing OrElse source.IsDisposed Then Return tours
 
         VelratoGuideRuntime.IdentityFor(source)
@@ -181,7 +181,7 @@ Public NotInheritable Class VelratoGuideTourCatalog
         Return tours.OrderByDescending(Function(t) t.SelectionPriority).ThenBy(Function(t) t.Title).ToList()
     End Function
 
-    Private Shared Function IdentityMatchesSource(definition As VelratoGuideTourDef, source As Control) As Boolean
+    Private Shared Function IdentityMatchesSource(definition As SilaGuideTourDef, source As Control) As Boolean
         Dim owner = VelratoGuideTourState.SourceRoot(definition, source)
         If owner Is Nothing Then Return False
         ' When native form types are declared, they decide the match and the identity string is
@@ -193,16 +193,16 @@ Public NotInheritable Class VelratoGuideTourCatalog
         Return String.Equals(definition.Identity, VelratoGuideRuntime.IdentityFor(owner), StringComparison.OrdinalIgnoreCase)
     End Function
 
-    Public Shared Function TopicEntryChoices(topicId As String) As List(Of VelratoGuideTourDef)
+    Public Shared Function TopicEntryChoices(topicId As String) As List(Of SilaGuideTourDef)
         Dim candidates = LoadAll().Where(Function(t) t.Topic = topicId).ToList()
-        Dim byIdentity As List(Of VelratoGuideTourDef) = candidates.Where(Function(t) t.Identity <> String.Empty).ToList()
+        Dim byIdentity As List(Of SilaGuideTourDef) = candidates.Where(Function(t) t.Identity <> String.Empty).ToList()
         ' Without identity tours, every topic tour is returned in file order, unfiltered and
         ' unsorted.
         If byIdentity.Count = 0 Then
             Return candidates
         End If
 
-        Dim result As New List(Of VelratoGuideTourDef)()
+        Dim result As New List(Of SilaGuideTourDef)()
         For Each tour In byIdentity.Where(Function(t) Not t.EntryRequiresCurrent AndAlso t.EntryOpenBar <> String.Empty)
             Dim reason = VelratoGuideTourAccess.Check(tour.Steps(0), Nothing, tour.EntryOpenBar)
             ' Tours are checked here with no open screen, so "ContextStateUnknown" is accepted as
@@ -250,7 +250,7 @@ Public NotInheritable Class VelratoGuideTourCatalog
         Return True
     End Function
 
-    Public Shared Function FindForContext(topicId As String, source As Control) As VelratoGuideTourDef
+    Public Shared Function FindForContext(topicId As String, source As Control) As SilaGuideTourDef
         If source Is Nothing OrElse source.IsDisposed Then Return Nothing
         Dim identity = VelratoGuideRuntime.IdentityFor(source)
         ' If any topic tour matches the source, only auto-select tours that are currently

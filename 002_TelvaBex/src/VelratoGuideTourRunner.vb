@@ -16,7 +16,7 @@ Public NotInheritable Class VelratoGuideTourRunner
         End Get
     End Property
 
-    Private ReadOnly _def As VelratoGuideTourDef
+    Private ReadOnly _def As SilaGuideTourDef
     Private ReadOnly _guide As Form
     Private ReadOnly _timer As New Timer With {.Interval = 150}
     Private _index As Integer = -1
@@ -47,7 +47,7 @@ Public NotInheritable Class VelratoGuideTourRunner
     Private _advancing As Boolean
     Private _finished As Boolean
 
-    Private Sub New(def As VelratoGuideTourDef, guide As Form, source As Control)
+    Private Sub New(def As SilaGuideTourDef, guide As Form, source As Control)
         _def = def
         _guide = guide
         _source = New WeakReference(source)
@@ -60,12 +60,12 @@ Public NotInheritable Class VelratoGuideTourRunner
         End Get
     End Property
 
-    Public Shared Function Start(def As VelratoGuideTourDef, guide As Form) As VelratoGuideTourRunner
+    Public Shared Function Start(def As SilaGuideTourDef, guide As Form) As VelratoGuideTourRunner
         Return StartFor(def, guide, Nothing)
     End Function
 
     ''' <summary>Start a tour with the source control captured at the call site.</summary>
-    Public Shared Function StartFor(def As VelratoGuideTourDef, guide As Form, source As Control) As VelratoGuideTourRunner
+    Public Shared Function StartFor(def As SilaGuideTourDef, guide As Form, source As Control) As VelratoGuideTourRunner
         ' The failure is cleared first. A missing definition or zero steps returns Nothing with an
         ' empty failure.
         _lastStartFailure = String.Empty
@@ -85,8 +85,8 @@ Public NotInheritable Class VelratoGuideTourRunner
     Public Shared Function ShowOne(formName As String, controlName As String,
                                    text As String, openBar As String,
                                    guide As Form) As VelratoGuideTourRunner
-        Dim def As New VelratoGuideTourDef() With {.Id = "show", .Title = text}
-        def.Steps.Add(New VelratoGuideTourStep() With {.FormName = formName,
+        Dim def As New SilaGuideTourDef() With {.Id = "show", .Title = text}
+        def.Steps.Add(New SilaGuideTourStep() With {.FormName = formName,
                                                      .ControlName = controlName,
                                                      .Text = text, .OpenBar = openBar})
         Return Start(def, guide)
@@ -304,7 +304,7 @@ Public NotInheritable Class VelratoGuideTourRunner
 
     Private Function DefaultBar() As String
         ' The first step with an OpenBar wins; otherwise, the definition's EntryOpenBar is used.
-        Dim first As VelratoGuideTourStep =
+        Dim first As SilaGuideTourStep =
                 _def.Steps.FirstOrDefault(Function(st) st.OpenBar <> String.Empty)
         If first IsNot Nothing Then Return first.OpenBar
         Return _def.EntryOpenBar
@@ -323,7 +323,7 @@ Public NotInheritable Class VelratoGuideTourRunner
         Return source
     End Function
 
-    Private Function ContextFor(st As VelratoGuideTourStep,
+    Private Function ContextFor(st As SilaGuideTourStep,
                                 ByRef status As String) As VelratoGuideTourContext
         status = VelratoGuideTourTargets.SourceModeFailure(_def, SourceControl())
         If status <> String.Empty Then Return Nothing
@@ -447,7 +447,7 @@ Public NotInheritable Class VelratoGuideTourRunner
             Exit Sub
         End If
 
-        Dim st As VelratoGuideTourStep = _def.Steps(_index)
+        Dim st As SilaGuideTourStep = _def.Steps(_index)
         Dim whyCtx As String = String.Empty
         Dim ctx As VelratoGuideTourContext =
                 ContextFor(st, whyCtx)

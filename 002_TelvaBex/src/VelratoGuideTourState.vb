@@ -24,7 +24,7 @@ Friend NotInheritable Class VelratoGuideTourState
     ''' "FrmQaidMaly@x" gives "FrmQaidMaly". A blank Identity, or no match up to the top-level
     ''' parent, gives Nothing.
     ''' </summary>
-    Friend Shared Function SourceRoot(ByVal def As VelratoGuideTourDef, ByVal source As Control) As Control
+    Friend Shared Function SourceRoot(ByVal def As SilaGuideTourDef, ByVal source As Control) As Control
         If String.IsNullOrWhiteSpace(def.Identity) Then Return Nothing
 
         Dim c As Control = source
@@ -79,7 +79,7 @@ Friend NotInheritable Class VelratoGuideTourState
     ''' <summary>
     ''' Only "context" conditions count, and an uncertain result is treated as no match.
     ''' </summary>
-    Friend Shared Function ContextMatches(ByVal definition As VelratoGuideTourDef, ByVal root As Control) As Boolean
+    Friend Shared Function ContextMatches(ByVal definition As SilaGuideTourDef, ByVal root As Control) As Boolean
         Dim result As Boolean? = Matches(definition.EntryWhen.Where(Function(condition)
                                                                         Return condition.Kind = "context"
                                                                     End Function), root)
@@ -272,7 +272,7 @@ Friend NotInheritable Class VelratoGuideTourState
     ''' An empty string means the tour may start. When no root is found and none is required,
     ''' conditions are not checked at all.
     ''' </summary>
-    Friend Shared Function StartFailure(ByVal def As VelratoGuideTourDef, ByVal source As Control) As String
+    Friend Shared Function StartFailure(ByVal def As SilaGuideTourDef, ByVal source As Control) As String
         Dim root = SourceRoot(def, source)
         If def.EntryRequiresCurrent AndAlso root Is Nothing Then Return "StateRequiresCurrentContext"
         If root Is Nothing Then Return String.Empty

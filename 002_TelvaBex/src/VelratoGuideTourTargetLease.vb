@@ -13,13 +13,13 @@ Friend NotInheritable Class VelratoGuideTourTargetLease
 	Implements IDisposable
 
 	Private ReadOnly _context As VelratoGuideTourContext
-	Private ReadOnly _step As VelratoGuideTourStep
+	Private ReadOnly _step As SilaGuideTourStep
 	Private ReadOnly _done As Action
 	Private _control As Control
 	Private _bar As BarItem
 	Private _menuTarget As VelratoGuideToolStripTarget
-	Private _dxPopupTarget As VelratoGuideDxPopupTarget
-	Private _popupOpenWitness As VelratoGuideDxPopupOpenWitness
+	Private _dxPopupTarget As SilaGuideDxPopupTarget
+	Private _popupOpenWitness As SilaGuideDxPopupOpenWitness
 	Private _link As BarItemLink
 	Private _grid As GridView
 	Private _column As DevExpress.XtraGrid.Columns.GridColumn
@@ -73,7 +73,7 @@ Friend NotInheritable Class VelratoGuideTourTargetLease
 			Return _context.Root
 		End Get
 	End Property
-	Friend Sub New(context As VelratoGuideTourContext, step1 As VelratoGuideTourStep, done As Action)
+	Friend Sub New(context As VelratoGuideTourContext, step1 As SilaGuideTourStep, done As Action)
 		_context = context : _step = step1 : _done = done
 		Try
 			Resolve()
@@ -114,7 +114,7 @@ Friend NotInheritable Class VelratoGuideTourTargetLease
 				' blank.
 				If _step.Expect = "text" Then AddHandler _control.Leave, AddressOf ControlDone
 				If _step.Expect = "popup" Then
-					_popupOpenWitness = VelratoGuideDxPopupOpenWitness.Create(owner, _control, _step.MenuPath, _done)
+					_popupOpenWitness = SilaGuideDxPopupOpenWitness.Create(owner, _control, _step.MenuPath, _done)
 					If _popupOpenWitness Is Nothing Then _constructionStatus = "UnresolvedTarget" : Return
 				End If
 			Case "bar" : _control = owner
@@ -126,7 +126,7 @@ Friend NotInheritable Class VelratoGuideTourTargetLease
 					If bars.Count = 1 Then _bar = bars(0)
 					If bars.Count > 1 Then _constructionStatus = "AmbiguousTarget"
 					If _bar IsNot Nothing AndAlso _step.Expect = "click" Then AddHandler _bar.ItemClick, AddressOf BarDone
-					If _step.MenuPath IsNot Nothing AndAlso _step.MenuPath.Length > 0 Then _dxPopupTarget = VelratoGuideDxPopupTarget.Create(owner, _step.MenuPath, TargetName(), _constructionStatus) : Return
+					If _step.MenuPath IsNot Nothing AndAlso _step.MenuPath.Length > 0 Then _dxPopupTarget = SilaGuideDxPopupTarget.Create(owner, _step.MenuPath, TargetName(), _constructionStatus) : Return
 				Else : _constructionStatus = "UnresolvedTarget" : Return
 				End If
 			Case "column"

@@ -349,7 +349,7 @@ Public NotInheritable Class VelratoImportAccountLookup
     Public Function InferParent(typedNumber As String) As VelratoImportAccountInfo
         Dim number As String = VelratoImportValueParser.NormalizeDigits(VelratoImportTextNormalizer.Clean(typedNumber))
         If number = "" Then Return Nothing
-        Dim parentNumber As String = VelratoTreeNumbering.LongestPrefixParent(number, _byID.Values.Select(Function(a) a.TreeNum))
+        Dim parentNumber As String = SilaTreeNumbering.LongestPrefixParent(number, _byID.Values.Select(Function(a) a.TreeNum))
         If parentNumber = "" Then Return Nothing
         Return FindNumber(parentNumber)
     End Function
@@ -441,14 +441,14 @@ Public NotInheritable Class VelratoImportAccountLookup
             Dim problem As String = ParentProblem(connection, transaction, parent.TreeID)
             If problem <> "" Then Throw New InvalidOperationException(problem + " (" + parent.Display + ")")
 
-            Dim number As VelratoTreeNumbering.Result
+            Dim number As SilaTreeNumbering.Result
             Dim typedNum As String = VelratoImportValueParser.NormalizeDigits(VelratoImportTextNormalizer.Clean(proposal.TypedNumber))
             ' A typed number is kept only if it sits under the parent and is free in both the
             ' snapshot and the database. Example: parent "12" and typed "1205" give TreeNum
             ' "1205" and TreeNumDoted "12-05".
             If typedNum <> "" AndAlso lookup.CanKeepNumber(typedNum, parent) AndAlso
                Not VelratoTreeImportProfile.NumberExists(connection, transaction, typedNum) Then
-                number = New VelratoTreeNumbering.Result() With {
+                number = New SilaTreeNumbering.Result() With {
                     .TreeNum = typedNum,
                     .TreeNumDoted = parent.TreeNum + "-" + typedNum.Substring(parent.TreeNum.Length)
                 }

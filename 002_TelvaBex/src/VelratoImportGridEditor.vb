@@ -21,12 +21,12 @@ End Class
 ''' <summary>لقطة سطر: موضع الفهرس + مرجع السطر (لاستعادة الحذف/الإضافة)</summary>
 Public NotInheritable Class VelratoImportRowSnapshot
     Public Property Index As Integer
-    Public Property Row As VelratoImportRow
+    Public Property Row As SilaImportRow
 End Class
 
 ''' <summary>عملية تحرير واحدة (تُسجَّل دفعةً في التراجع/الإعادة)</summary>
 Public NotInheritable Class VelratoImportEditOperation
-    Public Property Kind As VelratoImportEditKind
+    Public Property Kind As SilaImportEditKind
     Public ReadOnly Property CellChanges As New List(Of VelratoImportCellChange)
     Public ReadOnly Property AddedRows As New List(Of VelratoImportRowSnapshot)
     Public ReadOnly Property RemovedRows As New List(Of VelratoImportRowSnapshot)
@@ -70,14 +70,14 @@ End Class
 ''' </summary>
 Public NotInheritable Class VelratoImportGridEditor
     Public Const HistoryLimit As Integer = 50
-    Private ReadOnly _book As VelratoImportRowBook
+    Private ReadOnly _book As SilaImportRowBook
     Private ReadOnly _fields As List(Of String)
     Private ReadOnly _undo As New List(Of VelratoImportEditOperation)
     Private ReadOnly _redo As New List(Of VelratoImportEditOperation)
 
     ''' <param name="book">كتاب أسطر الاستيراد</param>
     ''' <param name="fieldOrder">ترتيب الأعمدة المعروضة</param>
-    Public Sub New(book As VelratoImportRowBook, fieldOrder As IEnumerable(Of String))
+    Public Sub New(book As SilaImportRowBook, fieldOrder As IEnumerable(Of String))
         If book Is Nothing Then Throw New ArgumentNullException(NameOf(book))
         _book = book
         ' The sequence is copied, so later changes to the caller's sequence do not affect the
@@ -131,7 +131,7 @@ Public NotInheritable Class VelratoImportGridEditor
     ''' ويُضاف سطر جديد عند تجاوز آخر الأسطر.
     ''' </summary>
     Public Function PasteAt(cells As IList(Of String()), anchorRowIndex As Integer, anchorField As String) As VelratoImportEditOperation
-        Dim op As New VelratoImportEditOperation() With {.Kind = VelratoImportEditKind.Paste}
+        Dim op As New VelratoImportEditOperation() With {.Kind = SilaImportEditKind.Paste}
         If cells Is Nothing OrElse cells.Count = 0 OrElse _fields.Count = 0 Then Return op
         Dim anchorCol = FieldIndex(anchorField)
         ' An anchor field that is not in the grid order falls back to the first column.
@@ -153,11 +153,11 @@ Public NotInheritable Class VelratoImportGridEditor
         op.FirstRowIndex = firstRow : op.FirstFieldIndex = anchorCol : op.LastFieldIndex = anchorCol + Math.Max(allowedCols, 1) - 1
         For r As Integer = 0 To cells.Count - 1
             Dim targetRowIndex = firstRow + r
-            Dim targetRow As VelratoImportRow
+            Dim targetRow As SilaImportRow
             If targetRowIndex < _book.Count Then
                 targetRow = _book(targetRowIndex)
             Else
-                targetRow = New VelratoImportRow()
+                targetRow = New SilaImportRow()
                 ' targetRowIndex always equals Count here, because the first row is at most
                 ' Count and rows are added one by one. The new row is therefore appended.
                 _book.InsertAt(targetRowIndex, targetRow)
@@ -178,7 +178,7 @@ Public NotInheritable Class VelratoImportGridEditor
 
     ''' <summary>يملأ كل الخلايا المحددة بالنص نفسه</summary>
     Public Function FillSelection(selection As IList(Of VelratoImportCellRef), value As String) As VelratoImportEditOperation
-        Dim op As New VelratoImportEditOperation() With {.Kind = VelratoImportEditKind.Fill}
+        Dim op As New VelratoImportEditOperation() With {.Kind = SilaImportEditKind.Fill}
         For Each ref In Distinct(selection)
             ApplyChange(op, _book(ref.RowIndex), ref.FieldName, value)
         Next
@@ -191,7 +191,7 @@ Public NotInheritable Class VelratoImportGridEditor
     ''' كل عمود (الخلايا المحددة في ذلك العمود) بقيمة أول خلية محددة فيه.
     ''' </summary>
     Public Function FillDown(selection As IList(Of VelratoImportCellRef)) As VelratoImportEditOperation
-        Dim op As New VelratoImportEditOperation() With {.Kind = VelratoImportEditKind.Fill}
+        Dim op As New VelratoImportEditOperation() With {.Kind = SilaImportEditKind.Fill}
         Dim refs = Distinct(selection)
         ' A single cell is filled from the row above it. In row 0 nothing is changed.
         If refs.Count = 1 Then
@@ -214,7 +214,7 @@ Public NotInheritable Class VelratoImportGridEditor
 
     ''' <summary>يمسح الخلايا المحددة</summary>
     Public Function ClearCells(selection As IList(Of VelratoImportCellRef)) As VelratoImportEditOperation
-        Dim op As New VelratoImportEditOperation() With {.Kind = VelratoImportEditKind.Clear}
+        Dim op As New VelratoImportEditOperation() With {.Kind = SilaImportEditKind.Clear}
         For Each ref In Distinct(selection)
             ApplyChange(op, _book(ref.RowIndex), ref.FieldName, "")
         Next
@@ -223,8 +223,8 @@ Public NotInheritable Class VelratoImportGridEditor
     End Function
 
     ''' <summary>يُسجِّل تعديل خلية واحدة داخل الشبكة كعملية تراجع/إعادة</summary>
-    Public Function RecordEdit(row As VelratoImportRow, fieldName As String, newText As String) As VelratoImportEditOperation
-        Dim op As New VelratoImportEditOperation() With {.Kind = VelratoImportEditKind.Edit}
+    Public Function RecordEdit(row As SilaImportRow, fieldName As String, newText As String) As VelratoImportEditOperation
+        Dim op As New VelratoImportEditOperation() With {.Kind = SilaImportEditKind.Edit}
         ' A Nothing row yields an empty operation, which Commit does not record.
         If row IsNot Nothing Then ApplyChange(op, row, fieldName, newText)
         Return Commit(op)
@@ -233,8 +233,8 @@ Public NotInheritable Class VelratoImportGridEditor
     ''' <summary>
     ''' يضيف أسطراً في آخر الكتاب.
     ''' </summary>
-    Public Function AddRows(rows As IList(Of VelratoImportRow)) As VelratoImportEditOperation
-        Dim op As New VelratoImportEditOperation() With {.Kind = VelratoImportEditKind.AddRows}
+    Public Function AddRows(rows As IList(Of SilaImportRow)) As VelratoImportEditOperation
+        Dim op As New VelratoImportEditOperation() With {.Kind = SilaImportEditKind.AddRows}
         If rows Is Nothing OrElse rows.Count = 0 Then Return op
         Dim at = _book.Count
         _book.AddRange(rows)
@@ -251,7 +251,7 @@ Public NotInheritable Class VelratoImportGridEditor
     ''' يحذف الأسطر التي مفاتيحها ضمن <paramref name="keys"/> مع حفظ مواضعها للتراجع.
     ''' </summary>
     Public Function RemoveRows(keys As IEnumerable(Of Guid)) As VelratoImportEditOperation
-        Dim op As New VelratoImportEditOperation() With {.Kind = VelratoImportEditKind.RemoveRows}
+        Dim op As New VelratoImportEditOperation() With {.Kind = SilaImportEditKind.RemoveRows}
         Dim wanted = New HashSet(Of Guid)(If(keys, Enumerable.Empty(Of Guid)()))
         ' Snapshots are taken before removing, in ascending index order, which is the order
         ' Revert relies on. Keys that are not in the book are ignored.
@@ -282,7 +282,7 @@ Public NotInheritable Class VelratoImportGridEditor
     End Function
 
     ''' <summary>يُسجَّل تغيير خلية فقط إن تغيّر النص فعلاً</summary>
-    Private Sub ApplyChange(op As VelratoImportEditOperation, row As VelratoImportRow, fieldName As String, newText As String)
+    Private Sub ApplyChange(op As VelratoImportEditOperation, row As SilaImportRow, fieldName As String, newText As String)
         ' Fields missing from the grid order are silently skipped and leave no change.
         If row Is Nothing OrElse FieldIndex(fieldName) < 0 Then Return
         Dim oldText = row.GetText(fieldName)

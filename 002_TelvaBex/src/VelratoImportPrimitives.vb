@@ -21,7 +21,7 @@ Public NotInheritable Class VelratoImportColumnDefinition
     Public Property FieldName As String
     Public Property Caption As String
     Public Property Aliases As IList(Of String)
-    Public Property ColumnType As VelratoImportColumnType
+    Public Property ColumnType As SilaImportColumnType
     Public Property Required As Boolean
     Public Property Width As Integer
     Public Property SummarySum As Boolean
@@ -31,7 +31,7 @@ Public NotInheritable Class VelratoImportColumnDefinition
     ' اسم نوع المرجع كما في VelratoImportLookupKind. بقيمة "" سلوك الفحص القياسي.
     Public Property Lookup As String = ""
 
-    Public Sub New(fieldName As String, caption As String, columnType As VelratoImportColumnType,
+    Public Sub New(fieldName As String, caption As String, columnType As SilaImportColumnType,
                    required As Boolean, ParamArray aliases As String())
         ' A null name or caption becomes an empty string.
         Me.FieldName = If(fieldName, "").Trim()
@@ -41,7 +41,7 @@ Public NotInheritable Class VelratoImportColumnDefinition
         ' The aliases are copied into a new list, and a Nothing array gives an empty list.
         Me.Aliases = New List(Of String)(If(aliases, New String() {}))
         ' Text columns default to a width of 150 and all other types to 100.
-        Me.Width = If(columnType = VelratoImportColumnType.Text, 150, 100)
+        Me.Width = If(columnType = SilaImportColumnType.Text, 150, 100)
     End Sub
 
     ''' <summary>
@@ -49,7 +49,7 @@ Public NotInheritable Class VelratoImportColumnDefinition
     ''' </summary>
     Public Shared Function IgnoredColumn(fieldName As String, ParamArray aliases As String()) _
         As VelratoImportColumnDefinition
-        Return New VelratoImportColumnDefinition(fieldName, fieldName, VelratoImportColumnType.Text, False, aliases) _
+        Return New VelratoImportColumnDefinition(fieldName, fieldName, SilaImportColumnType.Text, False, aliases) _
             With {.Ignored = True}
     End Function
 End Class

@@ -11,7 +11,7 @@ Public NotInheritable Class VelratoInactiveAccountsReportService
     ''' handlers can try it. Every other path returns True with result set, including the prompts
     ''' that ask for a parent account or a period.
     ''' </summary>
-    Public Shared Function TryProcessMessage(chatId As Long, userText As String, logContext As VelratoAiLogContext, ByRef result As VelratoProcessResult) As Boolean
+    Public Shared Function TryProcessMessage(chatId As Long, userText As String, logContext As SilaAiLogContext, ByRef result As SilaProcessResult) As Boolean
         result = Nothing
 
         Dim q As String = If(userText, "").Trim()
@@ -27,22 +27,22 @@ Public NotInheritable Class VelratoInactiveAccountsReportService
         ' Extraction runs on the trimmed original text rather than the normalized form.
         Dim parentText As String = ExtractParentAccountText(q, isInactive)
         If String.IsNullOrWhiteSpace(parentText) Then
-            result = VelratoProcessResult.CreateFailure("حدد الحساب الأب المطلوب، مثل: حسابات مدينون النشاط التي لم تتحرك في شهر 4.", "")
+            result = SilaProcessResult.CreateFailure("حدد الحساب الأب المطلوب، مثل: حسابات مدينون النشاط التي لم تتحرك في شهر 4.", "")
             Return True
         End If
 
-        Dim parentResolution As VelratoEntityResolutionResult = VelratoTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = parentText}, "account", logContext)
+        Dim parentResolution As SilaEntityResolutionResult = VelratoTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = parentText}, "account", logContext)
         If parentResolution Is Nothing OrElse Not parentResolution.IsResolved Then
             ' An unresolved parent is reported as a success that carries the suggestion text and a
             ' row count of 0. It is not reported as a failure.
-            result = VelratoProcessResult.CreateSuccess(BuildParentNotResolvedMessage(parentText, parentResolution), "", 0, "inactive_accounts", "", "", "", "application/pdf")
+            result = SilaProcessResult.CreateSuccess(BuildParentNotResolvedMessage(parentText, parentResolution), "", 0, "inactive_accounts", "", "", "", "application/pdf")
             Return True
         End If
 
         Dim parentRef As VelratoEntityRef = parentResolution.ResolvedEntity
         Dim range As VelratoPlanDateRange = VelratoAccountingInsightService.ResolveDateRange(q, logContext)
         If range Is Nothing OrElse String.IsNullOrWhiteSpace(range.From) OrElse String.IsNullOrWhiteSpace(range.To) Then
-            result = VelratoProcessResult.CreateFailure("ما الفترة المطلوبة؟ اكتب مثلاً: حسابات " & parentText & " التي لم تتحرك في شهر 4.", "")
+            result = SilaProcessResult.CreateFailure("ما الفترة المطلوبة؟ اكتب مثلاً: حسابات " & parentText & " التي لم تتحرك في شهر 4.", "")
             Return True
         End If
 
@@ -95,7 +95,7 @@ Public NotInheritable Class VelratoInactiveAccountsReportService
         Return text
     End Function
 
-    Private Shared Function BuildInactiveAccountsResult(parent As VelratoEntityRef, range As VelratoPlanDateRange, active As Boolean, logContext As VelratoAiLogContext) As VelratoProcessResult
+    Private Shared Function BuildInactiveAccountsResult(parent As VelratoEntityRef, range As VelratoPlanDateRange, active As Boolean, logContext As SilaAiLogContext) As SilaProcessResult
         ' A parent without an Id becomes 0, so the query then lists the children of TreeParentID
         ' 0.
         Dim parentId As Integer = parent.Id.GetValueOrDefault()
@@ -228,7 +228,7 @@ OPTION (MAXRECURSION 32)"
 
         ' The same label tags both the guarded query and the result.
         Dim dt As DataTable = VelratoReadOnlySqlGuard.ExecuteSelect(sql, parameters, logContext, If(active, "accounts_with_movement", "inactive_accounts"))
-        Return VelratoProcessResult.CreateSuccess(BuildMessage(parentCode, parentName, range, dt, active), sql, If(dt Is Nothing, 0, dt.Rows.Count), If(active, "accounts_with_movement", "inactive_accounts"), "", "", "", "application/pdf")
+        Return SilaProcessResult.CreateSuccess(BuildMessage(parentCode, parentName, range, dt, active), sql, If(dt Is Nothing, 0, dt.Rows.Count), If(active, "accounts_with_movement", "inactive_accounts"), "", "", "", "application/pdf")
     End Function
 
     Private Shared Function BuildMessage(parentCode As String, parentName As String, range As VelratoPlanDateRange, dt As DataTable, active As Boolean) As String
@@ -272,7 +272,7 @@ OPTION (MAXRECURSION 32)"
         Return sb.ToString().Trim()
     End Function
 
-    Private Shared Function BuildParentNotResolvedMessage(parentText As String, resolution As VelratoEntityResolutionResult) As String
+    Private Shared Function BuildParentNotResolvedMessage(parentText As String, resolution As SilaEntityResolutionResult) As String
         Dim sb As New StringBuilder()
         sb.AppendLine("لم أجد الحساب الأب:")
         sb.AppendLine("«" & parentText & "»")

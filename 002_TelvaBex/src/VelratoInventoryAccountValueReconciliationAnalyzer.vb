@@ -15,7 +15,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' Returns False only when the text is not this kind of request, leaving result as Nothing.
     ''' Once it returns True, result is set, either to a refusal or to the analysis.
     ''' </summary>
-    Public Shared Function TryProcessMessage(chatId As Long, userText As String, logContext As VelratoAiLogContext, ByRef result As VelratoProcessResult) As Boolean
+    Public Shared Function TryProcessMessage(chatId As Long, userText As String, logContext As SilaAiLogContext, ByRef result As SilaProcessResult) As Boolean
         result = Nothing
 
         Dim text = If(userText, "").Trim()
@@ -91,7 +91,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
         Return True
     End Function
 
-    Private Shared Function Analyze(chatId As Long, userText As String, logContext As VelratoAiLogContext) As VelratoProcessResult
+    Private Shared Function Analyze(chatId As Long, userText As String, logContext As SilaAiLogContext) As SilaProcessResult
         Dim accountText = ExtractInventoryAccountText(userText)
         If accountText = "" Then accountText = "المخزون السلعي"
 
@@ -99,14 +99,14 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
         ' any query.
         Dim accountResolution = VelratoTreeResolver.Resolve(New VelratoEntityRef("account") With {.Text = accountText}, "account", logContext)
         If accountResolution Is Nothing OrElse Not accountResolution.IsResolved Then
-            Return VelratoProcessResult.CreateFailure(BuildAccountResolutionMessage(accountText, accountResolution), "")
+            Return SilaProcessResult.CreateFailure(BuildAccountResolutionMessage(accountText, accountResolution), "")
         End If
 
         Dim account = accountResolution.ResolvedEntity
         ' An account resolved without an Id cannot scope the queries, so this stops before any
         ' query runs.
         If Not account.Id.HasValue Then
-            Return VelratoProcessResult.CreateFailure("لم أستطع تحديد رقم حساب المخزون من دليل الحسابات.", "")
+            Return SilaProcessResult.CreateFailure("لم أستطع تحديد رقم حساب المخزون من دليل الحسابات.", "")
         End If
 
         ' Any loader may yield Nothing. SafeDecimal turns a missing row or column into 0, which
@@ -133,7 +133,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
 
         Dim report = BuildPdfReport(account, accountBalanceRow, movementSummaryRow, warehouseSummaryRow, storeValues, topItems, riskItems, qaidRows, movementDifferenceRows, accountBalance, movementValue, warehouseValue, difference)
 
-        Dim exportResult As VelratoPdfExportResult = Nothing
+        Dim exportResult As SilaPdfExportResult = Nothing
         ' An export failure is swallowed so the chat reply is still sent, just without an
         ' attachment.
         Try
@@ -157,7 +157,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
                        If(movementDifferenceRows Is Nothing, 0, movementDifferenceRows.Rows.Count)
 
         If pdfExists Then
-            Return VelratoProcessResult.CreateSuccess(
+            Return SilaProcessResult.CreateSuccess(
                 shortMessage,
                 "inventory_account_vs_warehouse_value_reconciliation",
                 rowCount,
@@ -170,7 +170,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
 
         ' Still a success: the summary text is returned with empty document fields when no PDF was
         ' produced.
-        Return VelratoProcessResult.CreateSuccess(
+        Return SilaProcessResult.CreateSuccess(
             shortMessage,
             "inventory_account_vs_warehouse_value_reconciliation",
             rowCount,
@@ -187,7 +187,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' aggregate with no GROUP BY always yields one row, so an empty account returns 0 and counts
     ''' of 0 rather than no row.
     ''' </summary>
-    Private Shared Function LoadInventoryAccountBalance(inventoryAccountId As Integer, logContext As VelratoAiLogContext) As DataRow
+    Private Shared Function LoadInventoryAccountBalance(inventoryAccountId As Integer, logContext As SilaAiLogContext) As DataRow
         Dim parameters As New List(Of SqlParameter) From {
             New SqlParameter("@inventory_account_id", SqlDbType.Int) With {.Value = inventoryAccountId}
         }
@@ -234,7 +234,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' rows whose item or store is missing or deleted. StoreID &gt; 0 leaves out store ids of 0 or
     ''' below.
     ''' </summary>
-    Private Shared Function LoadWarehouseInventorySummary(logContext As VelratoAiLogContext) As DataRow
+    Private Shared Function LoadWarehouseInventorySummary(logContext As SilaAiLogContext) As DataRow
         Dim itemLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del")
         Dim storeLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStore", "st", "Del")
         Dim storeItemLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStoreItem", "si", "Del")
@@ -263,7 +263,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' to headers on both FatoraID and DocumentType, so a line is counted only under a header of
     ''' its own type.
     ''' </summary>
-    Private Shared Function LoadInventoryMovementValueSummary(logContext As VelratoAiLogContext) As DataRow
+    Private Shared Function LoadInventoryMovementValueSummary(logContext As SilaAiLogContext) As DataRow
         Dim signedQtySql = VelratoInventoryMovementSemantics.BuildSignedQuantitySql("s", "h")
         Dim costExpression = BuildMovementCostExpression()
         Dim conditions = BuildMovementValueConditions(logContext)
@@ -291,7 +291,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' missing or deleted are therefore grouped under a NULL StoreID with an empty name instead of
     ''' being dropped from the totals.
     ''' </summary>
-    Private Shared Function LoadInventoryValueByStore(logContext As VelratoAiLogContext) As DataTable
+    Private Shared Function LoadInventoryValueByStore(logContext As SilaAiLogContext) As DataTable
         Dim signedQtySql = VelratoInventoryMovementSemantics.BuildSignedQuantitySql("s", "h")
         Dim costExpression = BuildMovementCostExpression()
         Dim conditions = BuildMovementValueConditions(logContext)
@@ -326,7 +326,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' Stored balances with nonzero stock only, top 100 by absolute value. In Note, a negative
     ''' balance takes precedence over zero cost.
     ''' </summary>
-    Private Shared Function LoadTopInventoryItems(logContext As VelratoAiLogContext) As DataTable
+    Private Shared Function LoadTopInventoryItems(logContext As SilaAiLogContext) As DataTable
         Dim itemLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del")
         Dim storeLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStore", "st", "Del")
         Dim storeItemLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStoreItem", "si", "Del")
@@ -361,7 +361,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' Only negative stock, or nonzero stock at zero cost, is selected. The CASE tests the combined
     ''' condition first so such rows get the joint label rather than just the negative one.
     ''' </summary>
-    Private Shared Function LoadRiskInventoryItems(logContext As VelratoAiLogContext) As DataTable
+    Private Shared Function LoadRiskInventoryItems(logContext As SilaAiLogContext) As DataTable
         Dim itemLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del")
         Dim storeLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStore", "st", "Del")
         Dim storeItemLivePredicate = VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblStoreItem", "si", "Del")
@@ -403,7 +403,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' the header's document type has no sheet, and Note falls back to the header note when the
     ''' line note is empty.
     ''' </summary>
-    Private Shared Function LoadInventoryAccountQaidRows(inventoryAccountId As Integer, logContext As VelratoAiLogContext) As DataTable
+    Private Shared Function LoadInventoryAccountQaidRows(inventoryAccountId As Integer, logContext As SilaAiLogContext) As DataTable
         Dim parameters As New List(Of SqlParameter) From {
             New SqlParameter("@inventory_account_id", SqlDbType.Int) With {.Value = inventoryAccountId}
         }
@@ -453,7 +453,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' account gives Difference 20.000 and is listed. Entries posted to the account with no linked
     ''' document never appear here; they show only among the account entries.
     ''' </summary>
-    Private Shared Function LoadMovementQaidDifferenceRows(inventoryAccountId As Integer, logContext As VelratoAiLogContext) As DataTable
+    Private Shared Function LoadMovementQaidDifferenceRows(inventoryAccountId As Integer, logContext As SilaAiLogContext) As DataTable
         Dim parameters As New List(Of SqlParameter) From {
             New SqlParameter("@inventory_account_id", SqlDbType.Int) With {.Value = inventoryAccountId}
         }
@@ -552,13 +552,13 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
                                            accountBalance As Decimal,
                                            movementValue As Decimal,
                                            storedWarehouseValue As Decimal,
-                                           difference As Decimal) As VelratoGenericTableReport
+                                           difference As Decimal) As SilaGenericTableReport
         Dim reportTitle = "مطابقة حساب المخزون السلعي مع قيمة المخزون"
 
         ' Millisecond timestamp keeps file names distinct for repeated requests. SourceRowCount
         ' counts the six fixed summary rows plus data rows. It excludes the placeholder and
         ' recommendation rows.
-        Dim report As New VelratoGenericTableReport With {
+        Dim report As New SilaGenericTableReport With {
             .Title = reportTitle,
             .Caption = reportTitle,
             .FileName = "inventory_account_value_reconciliation_" & DateTime.Now.ToString("yyyyMMdd_HHmmssfff", CultureInfo.InvariantCulture) & ".pdf",
@@ -636,7 +636,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' Order must match the cell order written by AddRow; a column added here needs a cell there,
     ''' at the same position.
     ''' </summary>
-    Private Shared Sub AddColumns(report As VelratoGenericTableReport)
+    Private Shared Sub AddColumns(report As SilaGenericTableReport)
         report.Columns.Add(New VelratoGenericTableColumn With {.FieldName = "SectionName", .Caption = "القسم", .Alignment = "right", .Width = 145})
         report.Columns.Add(New VelratoGenericTableColumn With {.FieldName = "ItemName", .Caption = "البند", .Alignment = "right", .Width = 190})
         report.Columns.Add(New VelratoGenericTableColumn With {.FieldName = "DocumentDate", .Caption = "التاريخ", .Alignment = "center", .Width = 80})
@@ -652,7 +652,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' <summary>
     ''' Nothing becomes "" so every row always has exactly ten cells.
     ''' </summary>
-    Private Shared Sub AddRow(report As VelratoGenericTableReport,
+    Private Shared Sub AddRow(report As SilaGenericTableReport,
                               sectionName As String,
                               itemName As String,
                               documentDate As String,
@@ -663,7 +663,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
                               quantity As String,
                               amount As String,
                               note As String)
-        report.Rows.Add(New VelratoGenericTableRow With {
+        report.Rows.Add(New SilaGenericTableRow With {
             .Cells = New List(Of String) From {
                 If(sectionName, ""),
                 If(itemName, ""),
@@ -762,7 +762,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' balance queries, so for a user limited to some sheets the two sides of the comparison can
     ''' cover different documents.
     ''' </summary>
-    Private Shared Function BuildMovementValueConditions(logContext As VelratoAiLogContext) As List(Of String)
+    Private Shared Function BuildMovementValueConditions(logContext As SilaAiLogContext) As List(Of String)
         Dim conditions As New List(Of String) From {
             VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblFatora", "f", "Del"),
             VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblItem", "i", "Del"),
@@ -832,7 +832,7 @@ Public NotInheritable Class VelratoInventoryAccountValueReconciliationAnalyzer
     ''' At most eight suggestions are listed; Nothing entries are skipped without counting toward
     ''' the eight.
     ''' </summary>
-    Private Shared Function BuildAccountResolutionMessage(accountText As String, resolution As VelratoEntityResolutionResult) As String
+    Private Shared Function BuildAccountResolutionMessage(accountText As String, resolution As SilaEntityResolutionResult) As String
         Dim builder As New Text.StringBuilder()
         builder.AppendLine("لم أستطع تحديد حساب المخزون المطلوب:")
         builder.AppendLine("«" & accountText & "»")

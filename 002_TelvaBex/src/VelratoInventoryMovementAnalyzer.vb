@@ -26,7 +26,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         Return String.Equals((If(pendingEntityType, "")).Trim(), PendingItemAnalysis, StringComparison.OrdinalIgnoreCase)
     End Function
 
-    Public Shared Function TryAnalyzeSpecificItemRequest(chatId As Long, userText As String, logContext As VelratoAiLogContext, ByRef result As VelratoProcessResult) As Boolean
+    Public Shared Function TryAnalyzeSpecificItemRequest(chatId As Long, userText As String, logContext As SilaAiLogContext, ByRef result As SilaProcessResult) As Boolean
         result = Nothing
 
         ' Returning False leaves the request unclaimed, so other handlers can try it.
@@ -35,26 +35,26 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         Dim itemText As String = ExtractItemText(userText)
         ' Returning True with a failure stops further routing and asks for the item.
         If itemText = "" Then
-            result = VelratoProcessResult.CreateFailure("أحتاج تحديد الصنف للتحليل. مثال: حلل حركة الصنف طابعة في المخزن الرئيسي شهر 4.", "")
+            result = SilaProcessResult.CreateFailure("أحتاج تحديد الصنف للتحليل. مثال: حلل حركة الصنف طابعة في المخزن الرئيسي شهر 4.", "")
             Return True
         End If
 
         ' An unresolved or ambiguous item is not failed. It opens a pick session.
-        Dim resolution As VelratoEntityResolutionResult = VelratoItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = itemText}, logContext)
+        Dim resolution As SilaEntityResolutionResult = VelratoItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = itemText}, logContext)
         If resolution Is Nothing OrElse Not resolution.IsResolved Then
             result = BuildItemPendingResult(chatId, userText, itemText, resolution, logContext)
             Return True
         End If
 
-        Dim analysis As VelratoAccountingInsightAnalysisResult = AnalyzeItemMovementResolved(userText, itemText, resolution.ResolvedEntity, logContext)
+        Dim analysis As SilaAccountingInsightAnalysisResult = AnalyzeItemMovementResolved(userText, itemText, resolution.ResolvedEntity, logContext)
         result = AnalysisToProcessResult(analysis)
         Return True
     End Function
 
-    Public Shared Function TryResumePendingItemAnalysis(chatId As Long, userText As String, logContext As VelratoAiLogContext, ByRef result As VelratoProcessResult) As Boolean
+    Public Shared Function TryResumePendingItemAnalysis(chatId As Long, userText As String, logContext As SilaAiLogContext, ByRef result As SilaProcessResult) As Boolean
         result = Nothing
 
-        Dim pending As VelratoPendingPlanSession = Nothing
+        Dim pending As SilaPendingPlanSession = Nothing
         Dim pendingKey As String = ""
         ' Only the latest pending plan for the chat is considered. A plan of another type is left
         ' untouched.
@@ -62,7 +62,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         If Not IsInventoryAnalysisPendingType(pending.PendingEntityType) Then Return False
 
         ' A refusal returns before the pending plan is removed, so the plan stays in the store.
-        Dim accessRefusal As VelratoProcessResult = VelratoTelegramSecrecy.RestrictedReaderRefusal()
+        Dim accessRefusal As SilaProcessResult = VelratoTelegramSecrecy.RestrictedReaderRefusal()
         If accessRefusal IsNot Nothing Then
             result = accessRefusal
             Return True
@@ -83,7 +83,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         ' BuildItemPendingResult saves a fresh session with a new id, so at most one item-analysis
         ' prompt stays open per round.
         VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
-        Dim state As VelratoInventoryAnalysisItemPendingState = LoadPendingState(pending)
+        Dim state As SilaInventoryAnalysisItemPendingState = LoadPendingState(pending)
         ' The original request carries the store and date filters. The reply usually names only
         ' the item. Sources are tried in order: the saved state, then the session's UserText, then
         ' the current reply.
@@ -91,7 +91,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         If originalText Is Nothing Then originalText = pending.UserText
         If String.IsNullOrWhiteSpace(originalText) Then originalText = If(userText, "")
 
-        Dim resolution As VelratoEntityResolutionResult = VelratoItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = itemText}, logContext)
+        Dim resolution As SilaEntityResolutionResult = VelratoItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = itemText}, logContext)
         If resolution Is Nothing OrElse Not resolution.IsResolved Then
             result = BuildItemPendingResult(chatId, originalText, itemText, resolution, logContext)
             Return True
@@ -99,7 +99,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
 
         ' The analysis reads store and date filters from originalText, not from the reply.
         ' itemText is only used in messages.
-        Dim analysis As VelratoAccountingInsightAnalysisResult = AnalyzeItemMovementResolved(originalText, itemText, resolution.ResolvedEntity, logContext)
+        Dim analysis As SilaAccountingInsightAnalysisResult = AnalyzeItemMovementResolved(originalText, itemText, resolution.ResolvedEntity, logContext)
         result = AnalysisToProcessResult(analysis)
         Return True
     End Function
@@ -109,19 +109,19 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     ''' check. If the id no longer resolves, the plan is already gone and the request must be
     ''' resent.
     ''' </summary>
-    Public Shared Function ProcessPendingItemPick(chatId As Long, pending As VelratoPendingPlanSession, entityId As Integer, logContext As VelratoAiLogContext) As VelratoProcessResult
+    Public Shared Function ProcessPendingItemPick(chatId As Long, pending As SilaPendingPlanSession, entityId As Integer, logContext As SilaAiLogContext) As SilaProcessResult
         If pending Is Nothing OrElse Not IsInventoryAnalysisPendingType(pending.PendingEntityType) Then
-            Return VelratoProcessResult.CreateFailure("انتهت صلاحية اختيار الصنف. أرسل طلب التحليل مرة أخرى.", "")
+            Return SilaProcessResult.CreateFailure("انتهت صلاحية اختيار الصنف. أرسل طلب التحليل مرة أخرى.", "")
         End If
 
-        Dim accessRefusal As VelratoProcessResult = VelratoTelegramSecrecy.RestrictedReaderRefusal()
+        Dim accessRefusal As SilaProcessResult = VelratoTelegramSecrecy.RestrictedReaderRefusal()
         If accessRefusal IsNot Nothing Then Return accessRefusal
 
         VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
         Dim item As VelratoEntityRef = VelratoItemResolver.LookupById(entityId)
-        If item Is Nothing Then Return VelratoProcessResult.CreateFailure("الصنف المحدد لم يعد متاحاً. اكتب اسم الصنف أو رقمه مرة أخرى.", "")
+        If item Is Nothing Then Return SilaProcessResult.CreateFailure("الصنف المحدد لم يعد متاحاً. اكتب اسم الصنف أو رقمه مرة أخرى.", "")
 
-        Dim state As VelratoInventoryAnalysisItemPendingState = LoadPendingState(pending)
+        Dim state As SilaInventoryAnalysisItemPendingState = LoadPendingState(pending)
         Dim originalText As String = If(state Is Nothing, "", state.OriginalText)
         If originalText Is Nothing Then originalText = pending.UserText
         If String.IsNullOrWhiteSpace(originalText) Then originalText = pending.UserText
@@ -135,7 +135,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     ''' first, so "رصيد سالب" aimed at one item goes to the single-item analysis instead of the
     ''' negative-stock list. Anything unmatched falls back to the overall summary.
     ''' </summary>
-    Public Shared Function Analyze(userText As String, logContext As VelratoAiLogContext) As VelratoAccountingInsightAnalysisResult
+    Public Shared Function Analyze(userText As String, logContext As SilaAiLogContext) As SilaAccountingInsightAnalysisResult
         Dim normalized As String = VelratoAccountingInsightService.Normalize(userText)
 
         If LooksLikeSpecificItemAnalysis(normalized) Then
@@ -162,7 +162,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     ''' <summary>
     ''' Most negative balance first. The current stored balance is used, with no date filter.
     ''' </summary>
-    Private Shared Function AnalyzeNegativeStock(userText As String, logContext As VelratoAiLogContext) As VelratoAccountingInsightAnalysisResult
+    Private Shared Function AnalyzeNegativeStock(userText As String, logContext As SilaAiLogContext) As SilaAccountingInsightAnalysisResult
         Dim sql As String = "SELECT TOP 50" & vbLf &
             "  i.ItemID," & vbCrLf &
             "  i.ItemName," & vbCrLf &
@@ -179,7 +179,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
             "عالية", "راجع حركات هذه الأصناف أو نفذ جرد/تسوية من المسار المخصص بعد التأكد.")
     End Function
 
-    Private Shared Function AnalyzeZeroCostMovements(userText As String, logContext As VelratoAiLogContext) As VelratoAccountingInsightAnalysisResult
+    Private Shared Function AnalyzeZeroCostMovements(userText As String, logContext As SilaAiLogContext) As SilaAccountingInsightAnalysisResult
         Dim range As VelratoPlanDateRange = VelratoAccountingInsightService.ResolveDateRange(userText, logContext)
         Dim conditions As List(Of String) = BuildInventoryMovementConditions(range, logContext)
         ' A line is listed when either the line cost or the item-master cost is zero. NULL counts
@@ -214,7 +214,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
             "متوسطة", "التكلفة الصفرية قد تؤثر على الربح وقيمة المخزون؛ راجع بطاقة الصنف أو الفواتير.")
     End Function
 
-    Private Shared Function AnalyzeMovementsWithoutStore(userText As String, logContext As VelratoAiLogContext) As VelratoAccountingInsightAnalysisResult
+    Private Shared Function AnalyzeMovementsWithoutStore(userText As String, logContext As SilaAiLogContext) As SilaAccountingInsightAnalysisResult
         Dim range As VelratoPlanDateRange = VelratoAccountingInsightService.ResolveDateRange(userText, logContext)
         Dim conditions As List(Of String) = BuildInventoryMovementConditions(range, logContext)
         ' NULL and 0 both count as having no store.
@@ -249,7 +249,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     ''' calculated 0, so any nonzero stored balance is listed. Example: stored 10 and calculated 7.5
     ''' give a difference of 2.5.
     ''' </summary>
-    Private Shared Function AnalyzeStoredBalanceDifferences(userText As String, logContext As VelratoAiLogContext) As VelratoAccountingInsightAnalysisResult
+    Private Shared Function AnalyzeStoredBalanceDifferences(userText As String, logContext As SilaAiLogContext) As SilaAccountingInsightAnalysisResult
         Dim signedQty As String = VelratoInventoryMovementSemantics.BuildSignedQuantitySql("s", "h")
         Dim sql As String =
             "WITH MovementBalance AS (" & vbCrLf &
@@ -282,24 +282,24 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     ''' Used through Analyze, which has no chat session. Ambiguous items get a text list of
     ''' suggestions instead of a picker.
     ''' </summary>
-    Private Shared Function AnalyzeItemMovement(userText As String, logContext As VelratoAiLogContext) As VelratoAccountingInsightAnalysisResult
+    Private Shared Function AnalyzeItemMovement(userText As String, logContext As SilaAiLogContext) As SilaAccountingInsightAnalysisResult
         Dim itemText As String = ExtractItemText(userText)
         If itemText = "" Then
-            Return New VelratoAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = "أحتاج تحديد الصنف للتحليل. مثال: حلل حركة صنف طابعة في المخزن الرئيسي شهر 4."}
+            Return New SilaAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = "أحتاج تحديد الصنف للتحليل. مثال: حلل حركة صنف طابعة في المخزن الرئيسي شهر 4."}
         End If
 
-        Dim resolution As VelratoEntityResolutionResult = VelratoItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = itemText}, logContext)
+        Dim resolution As SilaEntityResolutionResult = VelratoItemResolver.Resolve(New VelratoEntityRef("item") With {.Text = itemText}, logContext)
         If resolution Is Nothing OrElse Not resolution.IsResolved Then
-            Return New VelratoAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = BuildItemNotResolvedMessage(itemText, resolution)}
+            Return New SilaAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = BuildItemNotResolvedMessage(itemText, resolution)}
         End If
 
         Return AnalyzeItemMovementResolved(userText, itemText, resolution.ResolvedEntity, logContext)
     End Function
 
-    Private Shared Function AnalyzeItemMovementResolved(userText As String, itemText As String, item As VelratoEntityRef, logContext As VelratoAiLogContext) As VelratoAccountingInsightAnalysisResult
+    Private Shared Function AnalyzeItemMovementResolved(userText As String, itemText As String, item As VelratoEntityRef, logContext As SilaAiLogContext) As SilaAccountingInsightAnalysisResult
         ' Guards against an entity without a positive id before it is used as @item_id.
         If item Is Nothing OrElse Not item.Id.HasValue OrElse item.Id.Value <= 0 Then
-            Return New VelratoAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = BuildItemNotResolvedMessage(itemText, Nothing)}
+            Return New SilaAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = BuildItemNotResolvedMessage(itemText, Nothing)}
         End If
 
         Dim storeText As String = ExtractStoreText(userText)
@@ -308,7 +308,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         ' A store that does not resolve is ignored. The analysis then covers all stores and the
         ' report prints no store line.
         If storeText <> "" Then
-            Dim storeResolution As VelratoEntityResolutionResult = VelratoStoreResolver.Resolve(New VelratoEntityRef("store") With {.Text = storeText}, logContext)
+            Dim storeResolution As SilaEntityResolutionResult = VelratoStoreResolver.Resolve(New VelratoEntityRef("store") With {.Text = storeText}, logContext)
             If storeResolution IsNot Nothing AndAlso storeResolution.IsResolved Then
                 storeId = storeResolution.ResolvedEntity.Id.Value
                 storeName = storeResolution.ResolvedEntity.Name
@@ -422,7 +422,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
 
         sb.AppendLine("التوصية: راجع آخر فواتير الصرف/البيع والجرد لهذا الصنف. إذا الرصيد المحفوظ لا يطابق الحركة، نفذ ترصيد الصنف أو جرداً من مسار الجرد بعد التأكيد.")
         sb.AppendLine("ملاحظة: هذا تحليل قراءة فقط.")
-        Return New VelratoAccountingInsightAnalysisResult() With {
+        Return New SilaAccountingInsightAnalysisResult() With {
             .Handled = True,
             .MessageText = sb.ToString().Trim(),
             .SqlPreview = sql,
@@ -444,7 +444,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         Return ExtractItemText(text) <> ""
     End Function
 
-    Private Shared Function AnalyzeInventorySummary(userText As String, logContext As VelratoAiLogContext) As VelratoAccountingInsightAnalysisResult
+    Private Shared Function AnalyzeInventorySummary(userText As String, logContext As SilaAiLogContext) As SilaAccountingInsightAnalysisResult
         Dim range As VelratoPlanDateRange = VelratoAccountingInsightService.ResolveDateRange(userText, logContext)
         Dim conditions As List(Of String) = BuildInventoryMovementConditions(range, logContext)
         Dim parameters As List(Of SqlParameter) = BuildDateParameters(range)
@@ -474,10 +474,10 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         sb.AppendLine()
         sb.AppendLine("التوصية: للمخاطر التفصيلية اطلب: أصناف رصيدها بالسالب، حركات بدون تكلفة، أو حركات مخزون بدون مخزن.")
         sb.AppendLine("ملاحظة: هذا تحليل قراءة فقط.")
-        Return New VelratoAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = sb.ToString().Trim(), .SqlPreview = sql, .RowsCount = If(dt Is Nothing, 0, dt.Rows.Count)}
+        Return New SilaAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = sb.ToString().Trim(), .SqlPreview = sql, .RowsCount = If(dt Is Nothing, 0, dt.Rows.Count)}
     End Function
 
-    Friend Shared Function BuildInventoryMovementConditions(range As VelratoPlanDateRange, logContext As VelratoAiLogContext) As List(Of String)
+    Friend Shared Function BuildInventoryMovementConditions(range As VelratoPlanDateRange, logContext As SilaAiLogContext) As List(Of String)
         Dim conditions As New List(Of String) From {
             VelratoRuntimeSchemaInspector.BuildOptionalSoftDeletePredicate("TblFatora", "f", "Del"),
             "ISNULL(f.DocumentWait, 0) <> 1",
@@ -512,7 +512,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     ''' Shows at most 10 rows even though the queries fetch up to 50. RowsCount reports the fetched
     ''' count. An empty result always reports low risk, whatever riskLevel is passed.
     ''' </summary>
-    Private Shared Function BuildInventoryRowsMessage(dt As DataTable, sql As String, title As String, filterLine As String, emptyText As String, rowFormatter As Func(Of DataRow, String), riskLevel As String, recommendation As String) As VelratoAccountingInsightAnalysisResult
+    Private Shared Function BuildInventoryRowsMessage(dt As DataTable, sql As String, title As String, filterLine As String, emptyText As String, rowFormatter As Func(Of DataRow, String), riskLevel As String, recommendation As String) As SilaAccountingInsightAnalysisResult
         Dim sb As New StringBuilder()
         sb.AppendLine(title)
         sb.AppendLine(filterLine)
@@ -539,7 +539,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
 
         sb.AppendLine("التوصية: " & recommendation)
         sb.AppendLine("ملاحظة: هذا تحليل قراءة فقط، ولم يتم تغيير أي رصيد.")
-        Return New VelratoAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = sb.ToString().Trim(), .SqlPreview = sql, .RowsCount = If(dt Is Nothing, 0, dt.Rows.Count)}
+        Return New SilaAccountingInsightAnalysisResult() With {.Handled = True, .MessageText = sb.ToString().Trim(), .SqlPreview = sql, .RowsCount = If(dt Is Nothing, 0, dt.Rows.Count)}
     End Function
 
     ''' <summary>
@@ -571,12 +571,12 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     ''' then resume through TryResumePendingItemAnalysis. Resolver suggestions come first, and the
     ''' LIKE search runs only when none are usable.
     ''' </summary>
-    Private Shared Function BuildItemPendingResult(chatId As Long, originalText As String, itemText As String, resolution As VelratoEntityResolutionResult, logContext As VelratoAiLogContext) As VelratoProcessResult
+    Private Shared Function BuildItemPendingResult(chatId As Long, originalText As String, itemText As String, resolution As SilaEntityResolutionResult, logContext As SilaAiLogContext) As SilaProcessResult
         ' Resolver suggestions are cleaned before any fallback search.
         Dim options As List(Of VelratoSuggestionOption) = NormalizeItemSuggestionOptions(If(resolution Is Nothing, Nothing, resolution.Suggestions))
         If options.Count = 0 Then options = BuildFallbackItemSuggestions(itemText, logContext)
 
-        Dim pending As VelratoPendingPlanSession = BuildPendingSession(chatId, originalText, itemText, options)
+        Dim pending As SilaPendingPlanSession = BuildPendingSession(chatId, originalText, itemText, options)
         Dim reply As Object = Nothing
         Dim msg As String = ""
 
@@ -593,22 +593,22 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
         End If
 
         VelratoAiSessionStore.SavePendingPlan(pending)
-        Return VelratoProcessResult.CreateNeedUserPick(msg, reply, pending)
+        Return SilaProcessResult.CreateNeedUserPick(msg, reply, pending)
     End Function
 
     ''' <summary>
     ''' The JSON state keeps the original text so a resumed or picked analysis can reapply its store
     ''' and date filters.
     ''' </summary>
-    Private Shared Function BuildPendingSession(chatId As Long, originalText As String, itemText As String, options As List(Of VelratoSuggestionOption)) As VelratoPendingPlanSession
-        Dim state As New VelratoInventoryAnalysisItemPendingState() With {
+    Private Shared Function BuildPendingSession(chatId As Long, originalText As String, itemText As String, options As List(Of VelratoSuggestionOption)) As SilaPendingPlanSession
+        Dim state As New SilaInventoryAnalysisItemPendingState() With {
             .OriginalText = If(originalText, ""),
             .AnalysisKind = "item_movement",
             .ItemText = If(itemText, ""),
             .StoreText = ExtractStoreText(originalText)
         }
 
-        Return New VelratoPendingPlanSession() With {
+        Return New SilaPendingPlanSession() With {
             .SessionId = Guid.NewGuid().ToString("N").Substring(0, 12),
             .ChatId = chatId,
             .UserText = If(originalText, ""),
@@ -628,10 +628,10 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     ''' <summary>
     ''' Malformed or empty JSON gives Nothing, and callers then fall back to the session's UserText.
     ''' </summary>
-    Private Shared Function LoadPendingState(pending As VelratoPendingPlanSession) As VelratoInventoryAnalysisItemPendingState
+    Private Shared Function LoadPendingState(pending As SilaPendingPlanSession) As SilaInventoryAnalysisItemPendingState
         If pending Is Nothing OrElse String.IsNullOrWhiteSpace(pending.PendingPlanJson) Then Return Nothing
         Try
-            Return JsonConvert.DeserializeObject(Of VelratoInventoryAnalysisItemPendingState)(pending.PendingPlanJson)
+            Return JsonConvert.DeserializeObject(Of SilaInventoryAnalysisItemPendingState)(pending.PendingPlanJson)
         Catch
             Return Nothing
         End Try
@@ -665,7 +665,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     ''' it goes through LIKE, % and _ in the term act as wildcards. Results are ordered exact name
     ''' first, then name prefix, then other matches.
     ''' </summary>
-    Private Shared Function BuildFallbackItemSuggestions(itemText As String, logContext As VelratoAiLogContext) As List(Of VelratoSuggestionOption)
+    Private Shared Function BuildFallbackItemSuggestions(itemText As String, logContext As SilaAiLogContext) As List(Of VelratoSuggestionOption)
         Dim result As New List(Of VelratoSuggestionOption)()
         Dim term As String = (If(itemText, "")).Trim()
         If term = "" Then Return result
@@ -727,11 +727,11 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     ''' <summary>
     ''' An unhandled analysis becomes a failure. RowsCount is clamped so it is never negative.
     ''' </summary>
-    Private Shared Function AnalysisToProcessResult(analysis As VelratoAccountingInsightAnalysisResult) As VelratoProcessResult
+    Private Shared Function AnalysisToProcessResult(analysis As SilaAccountingInsightAnalysisResult) As SilaProcessResult
         If analysis Is Nothing OrElse Not analysis.Handled Then
-            Return VelratoProcessResult.CreateFailure("لا أملك بيانات كافية للتحليل.", "")
+            Return SilaProcessResult.CreateFailure("لا أملك بيانات كافية للتحليل.", "")
         End If
-        Return VelratoProcessResult.CreateSuccess(If(analysis.MessageText, ""), If(analysis.SqlPreview, ""), Math.Max(0, analysis.RowsCount), "accounting_insight", "", "", "", "application/pdf")
+        Return SilaProcessResult.CreateSuccess(If(analysis.MessageText, ""), If(analysis.SqlPreview, ""), Math.Max(0, analysis.RowsCount), "accounting_insight", "", "", "", "application/pdf")
     End Function
 
     ''' <summary>
@@ -760,7 +760,7 @@ Public NotInheritable Class VelratoInventoryMovementAnalyzer
     ''' <summary>
     ''' Lists up to five suggestions. Null entries are skipped and not counted.
     ''' </summary>
-    Private Shared Function BuildItemNotResolvedMessage(itemText As String, resolution As VelratoEntityResolutionResult) As String
+    Private Shared Function BuildItemNotResolvedMessage(itemText As String, resolution As SilaEntityResolutionResult) As String
         Dim sb As New StringBuilder()
         sb.AppendLine("لم أستطع تحديد الصنف للتحليل:")
         sb.AppendLine("«" & itemText & "»")

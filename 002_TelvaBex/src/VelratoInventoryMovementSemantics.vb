@@ -9,7 +9,7 @@ Public NotInheritable Class VelratoInventoryMovementSemantics
     ''' Built once on first use of the class. The Excluded entries (5, 13, 17, 18) must be kept in
     ''' step with _excludedDocumentTypes by hand.
     ''' </summary>
-    Private Shared ReadOnly _entries As Dictionary(Of Integer, VelratoInventoryMovementSemanticsEntry) = BuildEntries()
+    Private Shared ReadOnly _entries As Dictionary(Of Integer, SilaInventoryMovementSemanticsEntry) = BuildEntries()
 
     Private Shared ReadOnly _excludedDocumentTypes() As Integer = {
         5,  ' temp sales
@@ -24,14 +24,14 @@ Public NotInheritable Class VelratoInventoryMovementSemantics
     Private Sub New()
     End Sub
 
-    Public Shared Function GetEntry(ByVal canonicalDocumentType As Integer) As VelratoInventoryMovementSemanticsEntry
+    Public Shared Function GetEntry(ByVal canonicalDocumentType As Integer) As SilaInventoryMovementSemanticsEntry
         ' Unknown types still count in reports. Their DisplayName is the number itself.
         If _entries.ContainsKey(canonicalDocumentType) Then Return _entries(canonicalDocumentType)
 
-        Return New VelratoInventoryMovementSemanticsEntry() With {
+        Return New SilaInventoryMovementSemanticsEntry() With {
             .CanonicalDocumentType = canonicalDocumentType,
             .DisplayName = canonicalDocumentType.ToString(CultureInfo.InvariantCulture),
-            .DirectionKind = VelratoInventoryMovementDirectionKind.Unknown,
+            .DirectionKind = SilaInventoryMovementDirectionKind.Unknown,
             .IncludeInReport = True,
             .Notes = "unknown_document_type"
         }
@@ -48,21 +48,21 @@ Public NotInheritable Class VelratoInventoryMovementSemantics
                                              ByVal quantityBase As Decimal,
                                              ByVal incomingRaw As Decimal,
                                              ByVal outgoingRaw As Decimal,
-                                             ByVal isProductionRow As Boolean) As VelratoInventoryMovementResolvedQuantities
+                                             ByVal isProductionRow As Boolean) As SilaInventoryMovementResolvedQuantities
 
-        Dim result As New VelratoInventoryMovementResolvedQuantities()
+        Dim result As New SilaInventoryMovementResolvedQuantities()
         Dim directionKind = GetEntry(canonicalDocumentType).DirectionKind
 
         Select Case directionKind
-            Case VelratoInventoryMovementDirectionKind.Incoming
+            Case SilaInventoryMovementDirectionKind.Incoming
                 result.IncomingQuantity = PreferPositive(incomingRaw, quantityBase)
                 result.DirectionLabel = "وارد"
 
-            Case VelratoInventoryMovementDirectionKind.Outgoing
+            Case SilaInventoryMovementDirectionKind.Outgoing
                 result.OutgoingQuantity = PreferPositive(outgoingRaw, quantityBase)
                 result.DirectionLabel = "صادر"
 
-            Case VelratoInventoryMovementDirectionKind.Mixed
+            Case SilaInventoryMovementDirectionKind.Mixed
                 ' Type 14 is the only Mixed type split by row: the production row is incoming and
                 ' the material rows are outgoing.
                 If canonicalDocumentType = 14 Then
@@ -81,7 +81,7 @@ Public NotInheritable Class VelratoInventoryMovementSemantics
                     result.DirectionLabel = "تسوية"
                 End If
 
-            Case VelratoInventoryMovementDirectionKind.Excluded
+            Case SilaInventoryMovementDirectionKind.Excluded
                 result.DirectionLabel = "مستبعد"
 
             ' Unknown types use the raw values when either is positive. Otherwise a positive base
@@ -129,36 +129,36 @@ Public NotInheritable Class VelratoInventoryMovementSemantics
         Return 0D
     End Function
 
-    Private Shared Function BuildEntries() As Dictionary(Of Integer, VelratoInventoryMovementSemanticsEntry)
-        Dim result As New Dictionary(Of Integer, VelratoInventoryMovementSemanticsEntry)()
+    Private Shared Function BuildEntries() As Dictionary(Of Integer, SilaInventoryMovementSemanticsEntry)
+        Dim result As New Dictionary(Of Integer, SilaInventoryMovementSemanticsEntry)()
 
-        AddEntry(result, 1, "فاتورة مبيعات", VelratoInventoryMovementDirectionKind.Outgoing, True, "Sales invoice reduces stock.")
-        AddEntry(result, 2, "فاتورة مشتريات", VelratoInventoryMovementDirectionKind.Incoming, True, "Purchase invoice increases stock.")
-        AddEntry(result, 3, "فاتورة مردودات مبيعات", VelratoInventoryMovementDirectionKind.Incoming, True, "Sales return restores stock.")
-        AddEntry(result, 4, "فاتورة مردودات مشتريات", VelratoInventoryMovementDirectionKind.Outgoing, True, "Purchase return reduces stock.")
-        AddEntry(result, 5, "عرض سعر", VelratoInventoryMovementDirectionKind.Excluded, False, "Temporary sales invoice is excluded from stock balance.")
-        AddEntry(result, 6, "مخزون أول المدة", VelratoInventoryMovementDirectionKind.Incoming, True, "Opening stock is incoming.")
-        AddEntry(result, 7, "تسوية جردية", VelratoInventoryMovementDirectionKind.Mixed, True, "Inventory count can add or subtract stock.")
-        AddEntry(result, 10, "مذكرة مخزون", VelratoInventoryMovementDirectionKind.Mixed, True, "Stock memo can add or subtract stock.")
-        AddEntry(result, 13, "طلب شراء", VelratoInventoryMovementDirectionKind.Excluded, False, "Temporary purchase invoice is excluded from stock balance.")
-        AddEntry(result, 14, "فاتورة تصنيع", VelratoInventoryMovementDirectionKind.Mixed, True, "Manufacturing consumes materials and receives the produced item row.")
-        AddEntry(result, 15, "إذن صرف", VelratoInventoryMovementDirectionKind.Outgoing, True, "Material issue reduces stock.")
-        AddEntry(result, 16, "إذن استلام", VelratoInventoryMovementDirectionKind.Incoming, True, "Material receipt increases stock.")
-        AddEntry(result, 17, "أمر بيع", VelratoInventoryMovementDirectionKind.Excluded, False, "Supply order is excluded from stock balance.")
-        AddEntry(result, 18, "أمر شراء", VelratoInventoryMovementDirectionKind.Excluded, False, "Purchase order is excluded from stock balance.")
+        AddEntry(result, 1, "فاتورة مبيعات", SilaInventoryMovementDirectionKind.Outgoing, True, "Sales invoice reduces stock.")
+        AddEntry(result, 2, "فاتورة مشتريات", SilaInventoryMovementDirectionKind.Incoming, True, "Purchase invoice increases stock.")
+        AddEntry(result, 3, "فاتورة مردودات مبيعات", SilaInventoryMovementDirectionKind.Incoming, True, "Sales return restores stock.")
+        AddEntry(result, 4, "فاتورة مردودات مشتريات", SilaInventoryMovementDirectionKind.Outgoing, True, "Purchase return reduces stock.")
+        AddEntry(result, 5, "عرض سعر", SilaInventoryMovementDirectionKind.Excluded, False, "Temporary sales invoice is excluded from stock balance.")
+        AddEntry(result, 6, "مخزون أول المدة", SilaInventoryMovementDirectionKind.Incoming, True, "Opening stock is incoming.")
+        AddEntry(result, 7, "تسوية جردية", SilaInventoryMovementDirectionKind.Mixed, True, "Inventory count can add or subtract stock.")
+        AddEntry(result, 10, "مذكرة مخزون", SilaInventoryMovementDirectionKind.Mixed, True, "Stock memo can add or subtract stock.")
+        AddEntry(result, 13, "طلب شراء", SilaInventoryMovementDirectionKind.Excluded, False, "Temporary purchase invoice is excluded from stock balance.")
+        AddEntry(result, 14, "فاتورة تصنيع", SilaInventoryMovementDirectionKind.Mixed, True, "Manufacturing consumes materials and receives the produced item row.")
+        AddEntry(result, 15, "إذن صرف", SilaInventoryMovementDirectionKind.Outgoing, True, "Material issue reduces stock.")
+        AddEntry(result, 16, "إذن استلام", SilaInventoryMovementDirectionKind.Incoming, True, "Material receipt increases stock.")
+        AddEntry(result, 17, "أمر بيع", SilaInventoryMovementDirectionKind.Excluded, False, "Supply order is excluded from stock balance.")
+        AddEntry(result, 18, "أمر شراء", SilaInventoryMovementDirectionKind.Excluded, False, "Purchase order is excluded from stock balance.")
 
         Return result
     End Function
 
-    Private Shared Sub AddEntry(ByVal target As IDictionary(Of Integer, VelratoInventoryMovementSemanticsEntry),
+    Private Shared Sub AddEntry(ByVal target As IDictionary(Of Integer, SilaInventoryMovementSemanticsEntry),
                                 ByVal canonicalDocumentType As Integer,
                                 ByVal displayName As String,
-                                ByVal directionKind As VelratoInventoryMovementDirectionKind,
+                                ByVal directionKind As SilaInventoryMovementDirectionKind,
                                 ByVal includeInReport As Boolean,
                                 ByVal notes As String)
         ' Assigning through the indexer means a repeated type replaces the earlier entry instead
         ' of throwing.
-        target(canonicalDocumentType) = New VelratoInventoryMovementSemanticsEntry() With {
+        target(canonicalDocumentType) = New SilaInventoryMovementSemanticsEntry() With {
             .CanonicalDocumentType = canonicalDocumentType,
             .DisplayName = displayName,
             .DirectionKind = directionKind,

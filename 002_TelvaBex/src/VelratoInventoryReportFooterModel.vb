@@ -8,12 +8,12 @@ Public NotInheritable Class VelratoInventoryReportFooterModel
     Public Const DifferenceCaption As String = "الفرق"
     Public Const BalanceCaption As String = "الـرصـيد"
 
-    Private _Lines As New List(Of VelratoInventoryReportFooterLine)
+    Private _Lines As New List(Of SilaInventoryReportFooterLine)
 
     ''' <summary>
     ''' This is the live list. Changes made through it change what ToPrintText prints.
     ''' </summary>
-    Public ReadOnly Property Lines As List(Of VelratoInventoryReportFooterLine)
+    Public ReadOnly Property Lines As List(Of SilaInventoryReportFooterLine)
         Get
             Return _Lines
         End Get
@@ -31,8 +31,8 @@ Public NotInheritable Class VelratoInventoryReportFooterModel
     ''' <summary>
     ''' Lines print in the order they are added.
     ''' </summary>
-    Public Function AddLine(caption As String) As VelratoInventoryReportFooterLine
-        Dim line As New VelratoInventoryReportFooterLine() With {.Caption = caption}
+    Public Function AddLine(caption As String) As SilaInventoryReportFooterLine
+        Dim line As New SilaInventoryReportFooterLine() With {.Caption = caption}
         Lines.Add(line)
         Return line
     End Function
@@ -219,11 +219,11 @@ Public NotInheritable Class VelratoInventoryReportFooterModel
     ''' Exact, case-sensitive match. If two lines share a caption, the first one added wins. Returns
     ''' Nothing when none matches.
     ''' </summary>
-    Public Function FindLine(caption As String) As VelratoInventoryReportFooterLine
+    Public Function FindLine(caption As String) As SilaInventoryReportFooterLine
         Return Lines.FirstOrDefault(Function(l) l.Caption = caption)
     End Function
 
-    Public Function FindMetric(lineCaption As String, metricCaption As String) As VelratoInventoryReportFooterMetric
+    Public Function FindMetric(lineCaption As String, metricCaption As String) As SilaInventoryReportFooterMetric
         Dim line = FindLine(lineCaption)
         If line Is Nothing Then Return Nothing
         Return line.Metrics.FirstOrDefault(Function(m) m.Caption = metricCaption)

@@ -53,7 +53,7 @@ Public NotInheritable Class VelratoInventoryReportFooterPresenter
         RefreshNumberVisuals()
     End Sub
 
-    Private Function NumberText(ByVal metric As VelratoInventoryReportFooterMetric) As String
+    Private Function NumberText(ByVal metric As SilaInventoryReportFooterMetric) As String
         Dim fallback As String = VelratoInventoryReportFooterModel.FormatDecimal(metric.Value, metric.Format)
         ' The model's own formatting is used when no snapshot is set, when the metric has no
         ' NumberKind, or when the guard returns False or throws.
@@ -176,7 +176,7 @@ Public NotInheritable Class VelratoInventoryReportFooterPresenter
             Loop
             If _model IsNot Nothing Then
                 For lineIndex As Integer = 0 To _model.Lines.Count - 1
-                    Dim line As VelratoInventoryReportFooterLine = _model.Lines(lineIndex)
+                    Dim line As SilaInventoryReportFooterLine = _model.Lines(lineIndex)
                     If Not String.IsNullOrWhiteSpace(line.Caption) Then
                         Dim heading As New LabelControl() With {
                             .Name = "StatisticsHeading" & lineIndex.ToString(Globalization.CultureInfo.InvariantCulture),
@@ -192,7 +192,7 @@ Public NotInheritable Class VelratoInventoryReportFooterPresenter
                         _headings.Add(heading)
                     End If
                     For metricIndex As Integer = 0 To line.Metrics.Count - 1
-                        Dim metric As VelratoInventoryReportFooterMetric = line.Metrics(metricIndex)
+                        Dim metric As SilaInventoryReportFooterMetric = line.Metrics(metricIndex)
                         Dim pair As New TableLayoutPanel() With {
                             .AutoSize = False,
                             .Margin = New Padding(3),
@@ -255,13 +255,13 @@ Public NotInheritable Class VelratoInventoryReportFooterPresenter
         ' blank line, e.g. "Stock  -  Qty: 12      Value: 3.50".
         If _numberSnapshot Is Nothing Then Return _model.ToPrintText()
         Dim lines As New List(Of String)()
-        For Each line As VelratoInventoryReportFooterLine In _model.Lines
-            lines.Add(line.Caption & "  -  " & String.Join("      ", line.Metrics.Select(Function(metric As VelratoInventoryReportFooterMetric) metric.Caption & ": " & NumberText(metric)).ToArray()))
+        For Each line As SilaInventoryReportFooterLine In _model.Lines
+            lines.Add(line.Caption & "  -  " & String.Join("      ", line.Metrics.Select(Function(metric As SilaInventoryReportFooterMetric) metric.Caption & ": " & NumberText(metric)).ToArray()))
         Next
         Return String.Join(vbNewLine & vbNewLine, lines)
     End Function
 
-    Public Function FormatMetric(ByVal metric As VelratoInventoryReportFooterMetric) As String
+    Public Function FormatMetric(ByVal metric As SilaInventoryReportFooterMetric) As String
         If metric Is Nothing Then Return String.Empty
         Return NumberText(metric)
     End Function
@@ -432,7 +432,7 @@ Public NotInheritable Class VelratoInventoryReportFooterPresenter
     ''' searching the control tree.
     ''' </summary>
     Private NotInheritable Class MetricControls
-        Public Property Metric As VelratoInventoryReportFooterMetric
+        Public Property Metric As SilaInventoryReportFooterMetric
         Public Property Pair As TableLayoutPanel
         Public Property Caption As LabelControl
         Public Property Editor As TextEdit

@@ -40,7 +40,7 @@ Partial Public NotInheritable Class VelratoInventoryValuationReplayService
         result.MaterialHeaders(DocumentKey(output)) = {grossTotal, grossForeign, currencyDiscount, grossForeign - netForeign, netMaterial, netForeign}
         ' Net foreign value is spread by value over the rows. A repeated IDNumber in the result
         ' makes ToDictionary throw.
-        Return VelratoInvoiceExpenseService.PreviewAllocation(allocationRows, netForeign, VelratoInvoiceExpenseAllocationMode.ByValue, True).Rows.Cast(Of DataRow)().ToDictionary(Function(r) L(r, "IDNumber"), Function(r) N(r, "ExpenseAllocated3"))
+        Return VelratoInvoiceExpenseService.PreviewAllocation(allocationRows, netForeign, SilaInvoiceExpenseAllocationMode.ByValue, True).Rows.Cast(Of DataRow)().ToDictionary(Function(r) L(r, "IDNumber"), Function(r) N(r, "ExpenseAllocated3"))
     End Function
 
     Private Shared Function PerpetualInventoryWithin(ByVal con As SqlConnection, ByVal tx As SqlTransaction) As Boolean

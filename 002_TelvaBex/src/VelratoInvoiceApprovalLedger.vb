@@ -15,7 +15,7 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
     Public Shared Event Changed()
 
     Private Shared ReadOnly Gate As New Object()
-    Private Shared ReadOnly Entries As New List(Of VelratoInvoiceApprovalEntry)()
+    Private Shared ReadOnly Entries As New List(Of SilaInvoiceApprovalEntry)()
     Private Shared ReadOnly TraceFolder As String = Path.Combine(
         Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData),
         "VelratoTechnology", "TelvaBex", "PendingApprovals")
@@ -43,7 +43,7 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
                                     documentNo As String, screenTitle As String,
                                     userNo As Long,
                                     postingTask As Threading.Tasks.Task(Of String),
-                                    printRequested As Boolean) As VelratoInvoiceApprovalEntry
+                                    printRequested As Boolean) As SilaInvoiceApprovalEntry
         ' A missing task or a blank connection string records nothing and returns Nothing, so
         ' callers must handle Nothing.
         If postingTask Is Nothing OrElse String.IsNullOrWhiteSpace(connectionString) Then Return Nothing
@@ -51,7 +51,7 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
         ' A malformed connection string throws here, before any trace file is written or any entry
         ' is listed.
         Dim b As New SqlClient.SqlConnectionStringBuilder(connectionString)
-        Dim entry As New VelratoInvoiceApprovalEntry() With {
+        Dim entry As New SilaInvoiceApprovalEntry() With {
             .ConnectionString = connectionString,
             .ServerName = Convert.ToString(b.DataSource, Globalization.CultureInfo.InvariantCulture),
             .DatabaseName = Convert.ToString(b.InitialCatalog, Globalization.CultureInfo.InvariantCulture),
@@ -77,7 +77,7 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
         Return entry
     End Function
 
-    Public Shared Sub Complete(entry As VelratoInvoiceApprovalEntry, outcomeText As String)
+    Public Shared Sub Complete(entry As SilaInvoiceApprovalEntry, outcomeText As String)
         If entry Is Nothing Then Return
         SyncLock Gate
             ' Only the first completion counts. Later calls, including calls on acknowledged
@@ -107,7 +107,7 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
     ''' This removes the entry whatever its state. A pending entry removed here no longer counts in
     ''' PendingCount, PendingTasks or WaitPendingAsync.
     ''' </summary>
-    Public Shared Sub Acknowledge(entry As VelratoInvoiceApprovalEntry)
+    Public Shared Sub Acknowledge(entry As SilaInvoiceApprovalEntry)
         If entry Is Nothing Then Return
         SyncLock Gate
             entry.Acknowledged = True
@@ -152,7 +152,7 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
     ''' <summary>
     ''' The result is a copy, so callers can enumerate it without holding the lock.
     ''' </summary>
-    Public Shared Function Failed(connectionString As String) As IList(Of VelratoInvoiceApprovalEntry)
+    Public Shared Function Failed(connectionString As String) As IList(Of SilaInvoiceApprovalEntry)
         SyncLock Gate
             Return Entries _
                 .Where(Function(e) e.State = VelratoInvoiceApprovalState.Failed AndAlso
@@ -185,7 +185,7 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
     ''' </summary>
     Public Shared Function FindPending(connectionString As String,
                                        fatoraId As Long,
-                                       sheet As Long) As VelratoInvoiceApprovalEntry
+                                       sheet As Long) As SilaInvoiceApprovalEntry
         SyncLock Gate
             Return Entries.FirstOrDefault(
                 Function(e) e.State = VelratoInvoiceApprovalState.Pending AndAlso
@@ -203,8 +203,8 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
     ''' Traces of entries still held by this instance match too. An error while listing ends the
     ''' scan with the items read so far.
     ''' </summary>
-    Public Shared Function ReadLeftovers(server As String, database As String) As IList(Of VelratoInvoiceApprovalLeftover)
-        Dim result As New List(Of VelratoInvoiceApprovalLeftover)()
+    Public Shared Function ReadLeftovers(server As String, database As String) As IList(Of SilaInvoiceApprovalLeftover)
+        Dim result As New List(Of SilaInvoiceApprovalLeftover)()
         Try
             If Not Directory.Exists(TraceFolder) Then Return result
             For Each path In Directory.GetFiles(TraceFolder, "*.json")
@@ -224,10 +224,10 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
     ''' <summary>
     ''' An unreadable or foreign file is skipped and left on disk.
     ''' </summary>
-    Private Shared Function TryReadLeftover(path As String, server As String, database As String) As VelratoInvoiceApprovalLeftover
+    Private Shared Function TryReadLeftover(path As String, server As String, database As String) As SilaInvoiceApprovalLeftover
         Try
             Dim json = File.ReadAllText(path, Encoding.UTF8)
-            Dim item = JsonConvert.DeserializeObject(Of VelratoInvoiceApprovalLeftover)(json)
+            Dim item = JsonConvert.DeserializeObject(Of SilaInvoiceApprovalLeftover)(json)
             If item Is Nothing Then Return Nothing
             If Not String.Equals(item.ServerName, server, StringComparison.OrdinalIgnoreCase) OrElse
                Not String.Equals(item.DatabaseName, database, StringComparison.OrdinalIgnoreCase) Then
@@ -245,20 +245,20 @@ Public NotInheritable Class VelratoInvoiceApprovalLedger
 
 #Region "مساعدات"
 
-    Private Shared Function SameCompany(entry As VelratoInvoiceApprovalEntry,
+    Private Shared Function SameCompany(entry As SilaInvoiceApprovalEntry,
                                         connectionString As String) As Boolean
         ' The comparison is exact and ordinal, so connection strings differing only in key order
         ' or spacing count as different companies. Nothing becomes "", which no listed entry has.
         Return String.Equals(entry.ConnectionString, If(connectionString, ""), StringComparison.Ordinal)
     End Function
 
-    Private Shared Sub WriteTrace(entry As VelratoInvoiceApprovalEntry)
+    Private Shared Sub WriteTrace(entry As SilaInvoiceApprovalEntry)
         Try
             Directory.CreateDirectory(TraceFolder)
             entry.TracePath = Path.Combine(TraceFolder, entry.Id.ToString("N", Globalization.CultureInfo.InvariantCulture) & ".json")
             ' The snapshot carries only server and database names, not the connection string, so
             ' leftovers are matched by those names.
-            Dim snapshot As New VelratoInvoiceApprovalLeftover() With {
+            Dim snapshot As New SilaInvoiceApprovalLeftover() With {
                 .ServerName = entry.ServerName,
                 .DatabaseName = entry.DatabaseName,
                 .FatoraID = entry.FatoraID,

@@ -49,7 +49,7 @@ Public NotInheritable Class VelratoInvoiceDocumentLifecycleService
                     ' may not hold the change. The caller gets the revision to check instead of a
                     ' plain failure.
                     Throw New VelratoManufacturingEffectiveCommitUnknownException(
-                        New VelratoInvoicePostingRequest With {.FatoraID = invoice, .SheetID = sheet}, result.EffectiveRevision, ex)
+                        New SilaInvoicePostingRequest With {.FatoraID = invoice, .SheetID = sheet}, result.EffectiveRevision, ex)
                 End If
             End If
             Throw
@@ -88,7 +88,7 @@ Public NotInheritable Class VelratoInvoiceDocumentLifecycleService
                     Return
                 ElseIf supplierPaymentTerminalCommitted Then
                     Throw New VelratoManufacturingEffectiveCommitUnknownException(
-                        New VelratoInvoicePostingRequest With {.FatoraID = invoice, .SheetID = sheet}, result.EffectiveRevision, ex)
+                        New SilaInvoicePostingRequest With {.FatoraID = invoice, .SheetID = sheet}, result.EffectiveRevision, ex)
                 End If
             End If
             Throw

@@ -66,7 +66,7 @@ Public Partial NotInheritable Class VelratoInvoiceDocumentPostingService
         ByVal con As SqlConnection,
         ByVal tx As SqlTransaction,
         ByVal header As DataRow,
-        ByVal request As VelratoInvoicePostingRequest)
+        ByVal request As SilaInvoicePostingRequest)
         ' The manufacturing batch is checked first, so a batch difference is reported with its own
         ' message before any header field.
         AssertApprovedBatchUnchanged(con, tx, header, request)
@@ -171,7 +171,7 @@ Public Partial NotInheritable Class VelratoInvoiceDocumentPostingService
         ByVal con As SqlConnection,
         ByVal tx As SqlTransaction,
         ByVal header As DataRow,
-        ByVal request As VelratoInvoicePostingRequest)
+        ByVal request As SilaInvoicePostingRequest)
         Dim savedBatch As VelratoManufacturingBatchDocument =
             VelratoManufacturingBatchService.Load(
                 con, tx, request.FatoraID, request.SheetID, True)
@@ -192,9 +192,9 @@ Public Partial NotInheritable Class VelratoInvoiceDocumentPostingService
         End If
 
         For Each proposed In request.ManufacturingOutputs
-            Dim saved As VelratoManufacturingBatchOutput =
+            Dim saved As SilaManufacturingBatchOutput =
                 savedBatch.Outputs.SingleOrDefault(
-                    Function(item As VelratoManufacturingBatchOutput) _
+                    Function(item As SilaManufacturingBatchOutput) _
                         item.OutputID = proposed.OutputID
                 )
             ' OverheadPercent counts only in ByPercentage mode. The manual amount, the
@@ -208,7 +208,7 @@ Public Partial NotInheritable Class VelratoInvoiceDocumentPostingService
                saved.CostCenterID <> proposed.CostCenterID OrElse
                Not Object.Equals(saved.SlahiaDate, proposed.SlahiaDate) OrElse
                ((request.AllocationMode =
-                    VelratoInvoiceExpenseAllocationMode.ByPercentage AndAlso
+                    SilaInvoiceExpenseAllocationMode.ByPercentage AndAlso
                  saved.OverheadPercent <> proposed.OverheadPercent) OrElse
                 (Not Object.Equals(
                     saved.ManualOverheadAmount,

@@ -1,5 +1,5 @@
 Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
-    Friend Shared Function SaveManufacturingWithin(connection As SqlClient.SqlConnection, transaction As SqlClient.SqlTransaction, request As VelratoInvoicePostingRequest) As VelratoInvoicePostingResult
+    Friend Shared Function SaveManufacturingWithin(connection As SqlClient.SqlConnection, transaction As SqlClient.SqlTransaction, request As SilaInvoicePostingRequest) As VelratoInvoicePostingResult
         ' Works only inside the caller's open transaction on the same connection. This method
         ' never commits.
         If connection Is Nothing OrElse transaction Is Nothing OrElse transaction.Connection IsNot connection Then Throw New InvalidOperationException("يلزم اتصال ومعاملة المستند المفتوحة نفسها.")
@@ -43,7 +43,7 @@ Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
             Try : Execute(connection, transaction, "SET CONTEXT_INFO 0x00") : Catch : End Try
         End Try
     End Function
-    Public Shared Function SaveApprovedManufacturingEdit(connectionString As String, request As VelratoInvoicePostingRequest, draftEdit As Func(Of SqlClient.SqlConnection, SqlClient.SqlTransaction, String, VelratoManufacturingBatchDocument)) As VelratoInvoicePostingResult
+    Public Shared Function SaveApprovedManufacturingEdit(connectionString As String, request As SilaInvoicePostingRequest, draftEdit As Func(Of SqlClient.SqlConnection, SqlClient.SqlTransaction, String, VelratoManufacturingBatchDocument)) As VelratoInvoicePostingResult
         ' Both the current and requested state must be approved, and journal suppression is
         ' refused.
         If request Is Nothing OrElse request.FatoraID <= 0 OrElse request.SheetID <= 0 OrElse request.FormType <> 14 OrElse request.ManufacturingOutputs Is Nothing OrElse request.EffectiveCorrectionSheetID > 0 OrElse request.DocumentWait <> 0 OrElse request.ExpectedDocumentWait <> 0 OrElse request.SuppressJournal Then Throw New ArgumentException("بيانات تعديل مذكرة التصنيع المعتمدة غير صحيحة.")
@@ -137,14 +137,14 @@ Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
         End Using
     End Function
 
-    Private Shared Function CopyApprovedEditRequest(source As VelratoInvoicePostingRequest, outputs As IEnumerable(Of VelratoManufacturingBatchOutput), mode As VelratoInvoiceExpenseAllocationMode, discount As Decimal?, workOrderLoading As Decimal, token As String) As VelratoInvoicePostingRequest
+    Private Shared Function CopyApprovedEditRequest(source As SilaInvoicePostingRequest, outputs As IEnumerable(Of SilaManufacturingBatchOutput), mode As SilaInvoiceExpenseAllocationMode, discount As Decimal?, workOrderLoading As Decimal, token As String) As SilaInvoicePostingRequest
         ' Expenses and ExpectedExpenses are not copied here; callers assign them.
-        Dim copy As New VelratoInvoicePostingRequest With {.FatoraID = source.FatoraID, .SheetID = source.SheetID, .FormType = source.FormType, .DocumentWait = source.DocumentWait, .ExpectedDocumentWait = source.ExpectedDocumentWait, .ExpectedDocumentSnapshot = source.ExpectedDocumentSnapshot, .BaseCurrencyID = source.BaseCurrencyID, .CostAsLastPurchase = source.CostAsLastPurchase, .AllocationMode = mode, .WorkOrderLoading = workOrderLoading, .ManufacturingDiscountPercent = discount, .RevaluationPreviewToken = token, .ReviewRecipientUserNo = source.ReviewRecipientUserNo}
+        Dim copy As New SilaInvoicePostingRequest With {.FatoraID = source.FatoraID, .SheetID = source.SheetID, .FormType = source.FormType, .DocumentWait = source.DocumentWait, .ExpectedDocumentWait = source.ExpectedDocumentWait, .ExpectedDocumentSnapshot = source.ExpectedDocumentSnapshot, .BaseCurrencyID = source.BaseCurrencyID, .CostAsLastPurchase = source.CostAsLastPurchase, .AllocationMode = mode, .WorkOrderLoading = workOrderLoading, .ManufacturingDiscountPercent = discount, .RevaluationPreviewToken = token, .ReviewRecipientUserNo = source.ReviewRecipientUserNo}
         copy.ManufacturingOutputs = outputs.Select(Function(row) row.Copy()).ToList()
         For Each item In source.HeaderValues : copy.HeaderValues(item.Key) = item.Value : Next
         Return copy
     End Function
-    Private Shared Function ApprovedEditRequestUnchanged(con As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, header As DataRow, request As VelratoInvoicePostingRequest) As Boolean
+    Private Shared Function ApprovedEditRequestUnchanged(con As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, header As DataRow, request As SilaInvoicePostingRequest) As Boolean
         ' Any exception from the batch check counts as changed, not as an error.
         Try : AssertApprovedBatchUnchanged(con, tx, header, request) : Catch : Return False : End Try
         ' A request without expenses leaves the stored expenses as they are, so only the batch is
@@ -181,7 +181,7 @@ Partial Public NotInheritable Class VelratoInvoiceDocumentPostingService
         If String.IsNullOrWhiteSpace(afterSnapshot) OrElse afterSnapshot.Length <> 64 Then Throw New InvalidOperationException("بصمة تدقيق التصنيع غير صحيحة.")
         Execute(con, tx, "INSERT dbo.TblManufacturingOperationAudit(FatoraID,DocumentType,Operation,BeforeSnapshot,AfterSnapshot,UserID,OccurredAt) VALUES(@invoice,@sheet,@operation,@before,@after,@user,SYSUTCDATETIME())", "@invoice", invoice, "@sheet", sheet, "@operation", operation, "@before", If(Not String.IsNullOrWhiteSpace(beforeSnapshot), CObj(beforeSnapshot), DBNull.Value), "@after", afterSnapshot, "@user", VelratoWorkspaceAuthorizationService.CurrentUserNumber())
     End Sub
-    Private Shared Function RecordSavedManufacturingReviewWithin(con As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, header As DataRow, request As VelratoInvoicePostingRequest, preview As VelratoInventoryValuationPreview, beforeCommit As Action) As VelratoInvoicePostingResult
+    Private Shared Function RecordSavedManufacturingReviewWithin(con As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, header As DataRow, request As SilaInvoicePostingRequest, preview As VelratoInventoryValuationPreview, beforeCommit As Action) As VelratoInvoicePostingResult
         AssertReviewDraftSaved(con, tx, header, request)
         ' The actor is read before recording, so the verification below checks the same user.
         Dim actor As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()

@@ -3,7 +3,7 @@ Imports System.Globalization
 
 Partial Public NotInheritable Class VelratoInvoiceEntryService
 
-    Public Shared Function ReapproveExistingInvoiceFromTelegram(fatoraId As Integer, documentType As Integer, ByVal logContext As VelratoAiLogContext) As VelratoInvoiceReapprovalLineResult
+    Public Shared Function ReapproveExistingInvoiceFromTelegram(fatoraId As Integer, documentType As Integer, ByVal logContext As SilaAiLogContext) As VelratoInvoiceReapprovalLineResult
         Dim lineResult As New VelratoInvoiceReapprovalLineResult With {
             .FatoraID = fatoraId,
             .DocumentType = documentType,
@@ -36,7 +36,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
                 con.Open()
                 Using tx = con.BeginTransaction()
                     Try
-                        Dim draft As New VelratoInvoiceApprovalDraft With {
+                        Dim draft As New SilaInvoiceApprovalDraft With {
                             .FatoraID = fatoraId,
                             .SheetId = documentType,
                             .InvoiceNumberText = fatoraId.ToString(CultureInfo.InvariantCulture),
@@ -235,7 +235,7 @@ WHERE FatoraID=@fatora_id
         Return InsertRow(con, tx, "TblFatoraHaraka", data, "IDNumber")
     End Function
 
-    Private Shared Function GenerateInvoicePdfAfterSave(saveResult As VelratoInvoiceEntrySaveResult, ByVal logContext As VelratoAiLogContext, ByRef failureMessage As String) As VelratoPdfExportResult
+    Private Shared Function GenerateInvoicePdfAfterSave(saveResult As VelratoInvoiceEntrySaveResult, ByVal logContext As SilaAiLogContext, ByRef failureMessage As String) As SilaPdfExportResult
         failureMessage = ""
         If saveResult Is Nothing OrElse saveResult.FatoraID <= 0 OrElse saveResult.DocumentType <= 0 Then
             Return Nothing
@@ -243,7 +243,7 @@ WHERE FatoraID=@fatora_id
 
         ' The PDF is offered before generation is attempted, so the offer is recorded even when
         ' generation fails.
-        VelratoAgentCommitments.OfferDocumentPdf("invoice", saveResult.DocumentType, saveResult.FatoraID, "")
+        SilaAgentCommitments.OfferDocumentPdf("invoice", saveResult.DocumentType, saveResult.FatoraID, "")
 
         Try
             Dim sourceConnectionString = saveResult.CapturedPrintSource
@@ -257,7 +257,7 @@ WHERE FatoraID=@fatora_id
                 Throw New InvalidOperationException("ReportCompanyChanged")
             End If
             Using VelratoSqlExecutor.BeginCapturedReportRead(sourceConnectionString)
-                Dim plan As New VelratoQueryPlan() With {
+                Dim plan As New SilaQueryPlan() With {
                     .Domain = "invoices",
                     .Measure = "invoice_detail",
                     .QueryShape = "single_lookup",
@@ -272,7 +272,7 @@ WHERE FatoraID=@fatora_id
                 ' An export counts as done only if the file exists on disk. Only then is the path
                 ' recorded against the invoice.
                 If exportResult IsNot Nothing AndAlso IO.File.Exists(exportResult.DocumentPath) Then
-                    VelratoAgentCommitments.RecordLegacyDocumentPdf(exportResult.DocumentPath, "invoice", saveResult.DocumentType, saveResult.FatoraID)
+                    SilaAgentCommitments.RecordLegacyDocumentPdf(exportResult.DocumentPath, "invoice", saveResult.DocumentType, saveResult.FatoraID)
                     Return exportResult
                 End If
                 failureMessage = "تعذر توليد ملف PDF للفاتورة."
@@ -284,11 +284,11 @@ WHERE FatoraID=@fatora_id
         End Try
     End Function
 
-    Private Shared Function BuildApprovalDraftFromSaveResult(chatId As Long, saveResult As VelratoInvoiceEntrySaveResult, ByVal logContext As VelratoAiLogContext) As VelratoInvoiceApprovalDraft
+    Private Shared Function BuildApprovalDraftFromSaveResult(chatId As Long, saveResult As VelratoInvoiceEntrySaveResult, ByVal logContext As SilaAiLogContext) As SilaInvoiceApprovalDraft
         ' Returns Nothing when the invoice details cannot be loaded. The loader's failure text is
         ' discarded.
         If saveResult Is Nothing OrElse saveResult.FatoraID <= 0 OrElse saveResult.DocumentType <= 0 Then Return Nothing
-        Dim draft As New VelratoInvoiceApprovalDraft With {
+        Dim draft As New SilaInvoiceApprovalDraft With {
             .ChatId = chatId,
             .OriginalText = "post-save invoice approval",
             .InvoiceNumberText = saveResult.FatoraID.ToString(CultureInfo.InvariantCulture),
@@ -302,7 +302,7 @@ WHERE FatoraID=@fatora_id
         Return draft
     End Function
 
-    Private Shared Function UpdateApprovalAccountBalancesAfterCommit(saveResult As VelratoInvoiceEntrySaveResult, ByVal logContext As VelratoAiLogContext, ByRef failureMessage As String) As Boolean
+    Private Shared Function UpdateApprovalAccountBalancesAfterCommit(saveResult As VelratoInvoiceEntrySaveResult, ByVal logContext As SilaAiLogContext, ByRef failureMessage As String) As Boolean
         failureMessage = ""
         ' When there is no entry, this returns False with an empty message, so the caller shows no
         ' error text.
@@ -316,7 +316,7 @@ WHERE FatoraID=@fatora_id
         End Try
     End Function
 
-    Private Shared Function UpdateItemBalancesAfterApproval(saveResult As VelratoInvoiceEntrySaveResult, ByVal logContext As VelratoAiLogContext, ByRef failureMessage As String) As Boolean
+    Private Shared Function UpdateItemBalancesAfterApproval(saveResult As VelratoInvoiceEntrySaveResult, ByVal logContext As SilaAiLogContext, ByRef failureMessage As String) As Boolean
         failureMessage = ""
         If saveResult Is Nothing OrElse saveResult.FatoraID <= 0 OrElse saveResult.DocumentType <= 0 Then Return False
         ' Document types that skip stock balancing count as success, so the caller reports the

@@ -67,7 +67,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
 
     ' Final posting of a desktop store sale.
     Private Shared Sub PostStoreSale(c As SqlConnection, tx As SqlTransaction, result As VelratoInvoiceEntrySaveResult, actor As Integer)
-        Dim head = LoadApprovalContextForUpdate(c, tx, New VelratoInvoiceApprovalDraft With {.FatoraID = result.FatoraID, .SheetId = result.DocumentType})
+        Dim head = LoadApprovalContextForUpdate(c, tx, New SilaInvoiceApprovalDraft With {.FatoraID = result.FatoraID, .SheetId = result.DocumentType})
         ' The header is reloaded under update lock. Posting continues only for a form type 1
         ' context.
         If head Is Nothing OrElse head.MainFormType <> 1 Then Throw New InvalidOperationException("STORE_POSTING_CONTEXT")
@@ -234,7 +234,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
             ' Commission rows require TblFatoraNisba. Without it the request is rejected rather
             ' than silently dropped.
             If ReadInt(ExecuteDataTable(c, tx, "SELECT CASE WHEN OBJECT_ID(N'dbo.TblFatoraNisba',N'U') IS NULL THEN 0 ELSE 1 END R").Rows(0), "R") <> 1 Then
-                Throw New VelratoWebRejection("WEB_FIELD_NOT_AVAILABLE", "rep_commission_rows")
+                Throw New SilaWebRejection("WEB_FIELD_NOT_AVAILABLE", "rep_commission_rows")
             End If
             Dim kindRuleIds As New HashSet(Of Long)()
             If commissionRows.Any(Function(r) r.ItemRuleId > 0) Then

@@ -36,7 +36,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
                 End If
             Catch ex As Exception When tolerant AndAlso
                 Not TypeOf ex Is SqlException AndAlso
-                    TryCast(ex, VelratoWebRejection) Is Nothing
+                    TryCast(ex, SilaWebRejection) Is Nothing
                 ' This applies only when tolerant. Any failure other than a SqlException or
                 ' VelratoWebRejection drops the journal comparison. Those two always propagate,
                 ' and every failure propagates when not tolerant.
@@ -64,7 +64,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         Return differences
     End Function
 
-    Private Shared Function WebCostStockAccounts(ctx As VelratoInvoiceApprovalContext) As HashSet(Of Integer)
+    Private Shared Function WebCostStockAccounts(ctx As SilaInvoiceApprovalContext) As HashSet(Of Integer)
         Dim accounts As New HashSet(Of Integer)()
 
         ' Only tree type 1 exempts any account. Otherwise every leg is compared.
@@ -147,7 +147,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         c As SqlConnection,
         tx As SqlTransaction,
         result As VelratoInvoiceEntrySaveResult,
-        ctx As VelratoInvoiceApprovalContext) As Dictionary(Of Integer, Decimal)
+        ctx As SilaInvoiceApprovalContext) As Dictionary(Of Integer, Decimal)
 
         Dim legs As New Dictionary(Of Integer, Decimal)()
         ' A missing expense table yields an empty, typed result. Only positive credits count,
@@ -176,8 +176,8 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
 
     Private Shared Sub CompareAssertedJournal(
         result As VelratoInvoiceEntrySaveResult,
-        ctx As VelratoInvoiceApprovalContext,
-        lines As List(Of VelratoInvoiceQaidLine),
+        ctx As SilaInvoiceApprovalContext,
+        lines As List(Of SilaInvoiceQaidLine),
         asserted As VelratoWebRequests.VelratoWebAssertedTotals,
         differences As List(Of String),
         Optional expenseNet As Dictionary(Of Integer, Decimal) = Nothing)
@@ -186,7 +186,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         Dim stockAccounts As HashSet(Of Integer) = WebCostStockAccounts(ctx)
         Dim engine As New Dictionary(Of Integer, Decimal)()
         ' A cost effect netting to zero is omitted.
-        For Each line As VelratoInvoiceQaidLine In lines
+        For Each line As SilaInvoiceQaidLine In lines
             Dim sum As Decimal = 0D
             engine.TryGetValue(line.TreeID, sum)
             ' The net per account is debit minus credit, each rounded to three places first. For
@@ -263,7 +263,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         ' The posting lock is taken before the context is loaded, so the posted figures are read
         ' under it.
         VelratoInventoryAtomicOperations.AcquireInvoicePostingLock(c, tx)
-        Dim leaving As VelratoInvoiceApprovalContext = LoadWebInvoicePostingContext(c, tx, result, cashBoxId)
+        Dim leaving As SilaInvoiceApprovalContext = LoadWebInvoicePostingContext(c, tx, result, cashBoxId)
         ' The awaiting-approval flag is cleared in the same transaction, before any journal row is
         ' written.
         ExecuteNonQuery(c,
@@ -276,12 +276,12 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
             ' An existing journal number is reused only when its TblQaidNo row matches this
             ' invoice. Otherwise a number is ensured afresh.
             result.QaidID = If(ReuseWebQaidNo(c, tx, leaving, actor, Date.Now), leaving.QaidID, EnsureApprovalQaidNo(c, tx, leaving, actor, Date.Now))
-            Dim lines As List(Of VelratoInvoiceQaidLine) = BuildApprovalQaidLines(leaving)
+            Dim lines As List(Of SilaInvoiceQaidLine) = BuildApprovalQaidLines(leaving)
             AppendWebCommissionLegs(c, tx, leaving, lines, actor)
             ' All lines are validated before the first insert, so a rejected journal writes no
             ' rows.
             ValidateQaidLines(lines)
-            For Each line As VelratoInvoiceQaidLine In lines
+            For Each line As SilaInvoiceQaidLine In lines
                 InsertInvoiceQaidRow(
                     c,
                     tx,
@@ -335,7 +335,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         Next
     End Sub
 
-    Private Shared Function ReuseWebQaidNo(c As SqlConnection, tx As SqlTransaction, ctx As VelratoInvoiceApprovalContext, actor As Integer, nowValue As Date) As Boolean
+    Private Shared Function ReuseWebQaidNo(c As SqlConnection, tx As SqlTransaction, ctx As SilaInvoiceApprovalContext, actor As Integer, nowValue As Date) As Boolean
         If ctx.QaidID <= 0 Then Return False
         ' UPDLOCK,HOLDLOCK keeps the number row locked until the transaction ends. Exactly one row
         ' must tie the number to this invoice and sheet; otherwise nothing is updated and False is

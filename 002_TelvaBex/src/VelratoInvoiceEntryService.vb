@@ -49,7 +49,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         Dim ctx = LoadApprovalContextForUpdate(
             con,
             tx,
-            New VelratoInvoiceApprovalDraft() With {.FatoraID = fatoraId, .SheetId = sheetId})
+            New SilaInvoiceApprovalDraft() With {.FatoraID = fatoraId, .SheetId = sheetId})
         ' Only MainFormType 16 is handled. Any other document, or a missing one, returns None
         ' without writing anything.
         If ctx Is Nothing OrElse ctx.MainFormType <> 16 Then Return VelratoOrderRepricingJournalOutcome.None
@@ -112,7 +112,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         Dim ctx = LoadApprovalContextForUpdate(
             con,
             tx,
-            New VelratoInvoiceApprovalDraft() With {.FatoraID = fatoraId, .SheetId = sheetId})
+            New SilaInvoiceApprovalDraft() With {.FatoraID = fatoraId, .SheetId = sheetId})
         ' Unlike the rebuild, a document that is not a production receipt is an error here, not a
         ' silent no-op.
         If ctx Is Nothing OrElse ctx.MainFormType <> 16 Then
@@ -126,7 +126,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
     Private Shared Sub InsertRepricingPendingAdjustment(
             con As System.Data.SqlClient.SqlConnection,
             tx As System.Data.SqlClient.SqlTransaction,
-            ctx As VelratoInvoiceApprovalContext,
+            ctx As SilaInvoiceApprovalContext,
             actor As Integer)
 
         ' Falls back to the first stock share's account when the store account is not set on the
@@ -217,7 +217,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
             con As System.Data.SqlClient.SqlConnection,
             tx As System.Data.SqlClient.SqlTransaction,
             qaidId As Integer,
-            ctx As VelratoInvoiceApprovalContext,
+            ctx As SilaInvoiceApprovalContext,
             treeId As Integer,
             ma As Decimal,
             da As Decimal,
@@ -256,7 +256,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
     Public Shared Function SaveDraftFromIntegration(
         draft As VelratoInvoiceEntryDraft,
         ByRef validationMessage As String,
-        Optional logContext As VelratoAiLogContext = Nothing) As VelratoInvoiceEntrySaveResult
+        Optional logContext As SilaAiLogContext = Nothing) As VelratoInvoiceEntrySaveResult
 
         ' Cleared first so a caller's earlier message never survives a successful save.
         validationMessage = ""
@@ -285,8 +285,8 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
     Public Shared Function TryProcessMessage(
         chatId As Long,
         userText As String,
-        logContext As VelratoAiLogContext,
-        ByRef result As VelratoProcessResult) As Boolean
+        logContext As SilaAiLogContext,
+        ByRef result As SilaProcessResult) As Boolean
 
         result = Nothing
 
@@ -294,7 +294,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         If cleanText = "" Then Return False
 
         If IsInvoiceTemplateRequest(cleanText) Then
-            result = VelratoProcessResult.CreateSuccess(
+            result = SilaProcessResult.CreateSuccess(
                 BuildInvoiceTemplate(cleanText),
                 "",
                 0,
@@ -306,7 +306,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
             Return True
         End If
 
-        Dim continued As VelratoProcessResult = Nothing
+        Dim continued As SilaProcessResult = Nothing
         If TryContinuePendingDraft(chatId, cleanText, logContext, continued) Then
             result = continued
             Return True
@@ -398,7 +398,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
     ''' These four states must match the ones accepted by TryProcessItemsInput.
     ''' </summary>
     Public Shared Function IsAwaitingInvoiceItems(chatId As Long) As Boolean
-        Dim pendingSession As VelratoPendingPlanSession = Nothing
+        Dim pendingSession As SilaPendingPlanSession = Nothing
         Dim lastError As String = ""
 
         If Not VelratoAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pendingSession, lastError) OrElse pendingSession Is Nothing Then
@@ -415,12 +415,12 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
     Public Shared Function TryProcessItemsInput(
         chatId As Long,
         payload As VelratoInvoiceItemInputPayload,
-        logContext As VelratoAiLogContext,
-        ByRef result As VelratoProcessResult) As Boolean
+        logContext As SilaAiLogContext,
+        ByRef result As SilaProcessResult) As Boolean
 
         result = Nothing
 
-        Dim pendingSession As VelratoPendingPlanSession = Nothing
+        Dim pendingSession As SilaPendingPlanSession = Nothing
         Dim lastError As String = ""
         If Not VelratoAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pendingSession, lastError) OrElse pendingSession Is Nothing Then
             Return False
@@ -442,7 +442,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         If extraction Is Nothing OrElse Not extraction.Success Then
             ' A failed extraction keeps the same session alive and asks again.
             VelratoAiSessionStore.TouchPendingPlan(pendingSession.SessionId, 0)
-            result = VelratoProcessResult.CreateNeedUserPick(
+            result = SilaProcessResult.CreateNeedUserPick(
                 If(extraction Is Nothing OrElse String.IsNullOrWhiteSpace(extraction.UserMessage),
                    "لم أستطع قراءة الأصناف من هذه الرسالة. اكتب الأصناف سطراً لكل صنف.",
                    extraction.UserMessage),
@@ -477,7 +477,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
             End If
             If String.IsNullOrWhiteSpace(renameInput) Then
                 VelratoAiSessionStore.TouchPendingPlan(pendingSession.SessionId, 0)
-                result = VelratoProcessResult.CreateNeedUserPick(
+                result = SilaProcessResult.CreateNeedUserPick(
                     BuildUnresolvedItemMessage(draft.Items(missingIndex), missingIndex, False, logContext),
                     BuildItemActionKeyboard(pendingSession.SessionId, True, logContext, missingIndex, draft.Items(missingIndex).ItemText),
                     pendingSession)
@@ -504,7 +504,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
                     PendingStore,
                     options,
                     logContext)
-                result = VelratoProcessResult.CreateNeedUserPick(
+                result = SilaProcessResult.CreateNeedUserPick(
                     "اختر مخزن الفاتورة أولاً، ثم أرسل الأصناف مرة أخرى.",
                     keyboard,
                     pendingSession)
@@ -525,7 +525,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
                 PendingStore,
                 storeOptions,
                 logContext)
-            result = VelratoProcessResult.CreateNeedUserPick(
+            result = SilaProcessResult.CreateNeedUserPick(
                 "اختر مخزن الفاتورة:",
                 storeKeyboard,
                 newSession)
@@ -551,7 +551,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         If draft.Items Is Nothing OrElse draft.Items.Count = 0 Then
             ' The retry session is saved without options, so the user replies with text only.
             Dim retrySession = SaveDraftSession(chatId, draft, PendingItemsList, Nothing)
-            result = VelratoProcessResult.CreateNeedUserPick(
+            result = SilaProcessResult.CreateNeedUserPick(
                 "لم أستطع استخراج أصناف واضحة. اكتب الأصناف سطراً لكل صنف، مثال:" & Environment.NewLine &
                 "طابعة باركود كمية 2 سعر 150" & Environment.NewLine &
                 "طابعة فواتير كمية 1 سعر 200",

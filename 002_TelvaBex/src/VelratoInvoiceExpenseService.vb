@@ -193,7 +193,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
         Next
     End Sub
 
-    Public Shared Sub SaveLines(connectionString As String, invoice As Long, sheet As Long, lines As IEnumerable(Of VelratoInvoiceExpenseLine), Optional mode As VelratoInvoiceExpenseAllocationMode? = Nothing, Optional expectedRows As IEnumerable(Of VelratoInvoiceExpenseLine) = Nothing)
+    Public Shared Sub SaveLines(connectionString As String, invoice As Long, sheet As Long, lines As IEnumerable(Of VelratoInvoiceExpenseLine), Optional mode As SilaInvoiceExpenseAllocationMode? = Nothing, Optional expectedRows As IEnumerable(Of VelratoInvoiceExpenseLine) = Nothing)
         VelratoBranchMode.RequireCompanionWrite(VelratoBranchHeader.Invoice, invoice, sheet)
         Using con As New SqlConnection(connectionString)
             con.Open()
@@ -208,7 +208,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
         SaveLines(con, tx, invoice, sheet, lines, Nothing, expectedRows)
     End Sub
 
-    Public Shared Sub SaveLines(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, lines As IEnumerable(Of VelratoInvoiceExpenseLine), Optional mode As VelratoInvoiceExpenseAllocationMode? = Nothing, Optional expectedRows As IEnumerable(Of VelratoInvoiceExpenseLine) = Nothing)
+    Public Shared Sub SaveLines(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, lines As IEnumerable(Of VelratoInvoiceExpenseLine), Optional mode As SilaInvoiceExpenseAllocationMode? = Nothing, Optional expectedRows As IEnumerable(Of VelratoInvoiceExpenseLine) = Nothing)
         ' With requireDraft, this locks the document and rejects approved or deleted ones before
         ' any line is touched.
         Header(con, tx, invoice, sheet, True)
@@ -317,16 +317,16 @@ Public NotInheritable Class VelratoInvoiceExpenseService
         End Using
     End Sub
 
-    Public Shared Function LoadAllocationMode(connectionString As String, invoice As Long, sheet As Long) As VelratoInvoiceExpenseAllocationMode
+    Public Shared Function LoadAllocationMode(connectionString As String, invoice As Long, sheet As Long) As SilaInvoiceExpenseAllocationMode
         Using con As New SqlConnection(connectionString)
             con.Open()
             ' allowDeletedReadOnly lets a deleted document still report its mode. A NULL column
             ' gives 0.
-            Return CType(Convert.ToInt32(N(Header(con, Nothing, invoice, sheet, False, True), "ExpenseAllocationMode")), VelratoInvoiceExpenseAllocationMode)
+            Return CType(Convert.ToInt32(N(Header(con, Nothing, invoice, sheet, False, True), "ExpenseAllocationMode")), SilaInvoiceExpenseAllocationMode)
         End Using
     End Function
 
-    Public Shared Sub SaveAllocationMode(connectionString As String, invoice As Long, sheet As Long, mode As VelratoInvoiceExpenseAllocationMode)
+    Public Shared Sub SaveAllocationMode(connectionString As String, invoice As Long, sheet As Long, mode As SilaInvoiceExpenseAllocationMode)
         VelratoBranchMode.RequireCompanionWrite(VelratoBranchHeader.Invoice, invoice, sheet)
         Using con As New SqlConnection(connectionString)
             con.Open()
@@ -337,10 +337,10 @@ Public NotInheritable Class VelratoInvoiceExpenseService
         End Using
     End Sub
 
-    Public Shared Sub SaveAllocationMode(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, mode As VelratoInvoiceExpenseAllocationMode)
+    Public Shared Sub SaveAllocationMode(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, mode As SilaInvoiceExpenseAllocationMode)
         Header(con, tx, invoice, sheet, True)
         ' This check comes after Header, so a non-draft document fails first.
-        If Not [Enum].IsDefined(GetType(VelratoInvoiceExpenseAllocationMode), mode) Then
+        If Not [Enum].IsDefined(GetType(SilaInvoiceExpenseAllocationMode), mode) Then
             Throw New ArgumentOutOfRangeException(NameOf(mode))
         End If
         Using cmd As New SqlCommand("UPDATE dbo.TblFatora SET ExpenseAllocationMode=@mode WHERE FatoraID=@invoice AND DocumentType=@sheet", con, tx)
@@ -598,7 +598,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
         Return GetManufacturingExpenseTotals(con, tx, invoice, sheet, N(loaded.Rows(0), "LoadedAmount")).Total
     End Function
 
-    Public Shared Function ApplyInvoiceCosts(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, expenseAmount As Decimal, mode As VelratoInvoiceExpenseAllocationMode, costAsLastPurchase As Boolean, Optional requireComplete As Boolean = True) As DataTable
+    Public Shared Function ApplyInvoiceCosts(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, expenseAmount As Decimal, mode As SilaInvoiceExpenseAllocationMode, costAsLastPurchase As Boolean, Optional requireComplete As Boolean = True) As DataTable
         Dim headerRow = Header(con, tx, invoice, sheet)
         Dim formType = Convert.ToInt32(N(headerRow, "FormType"))
         ' Lines are locked for the updates below. For form type 14, only lines with KmiaShra above
@@ -640,7 +640,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
     End Function
 
 
-    Public Shared Function PreviewPurchaseAllocation(lines As DataTable, totalBaseItems As Decimal, invoiceRate As Decimal, totalBaseExpense As Decimal, mode As VelratoInvoiceExpenseAllocationMode, requireComplete As Boolean) As DataTable
+    Public Shared Function PreviewPurchaseAllocation(lines As DataTable, totalBaseItems As Decimal, invoiceRate As Decimal, totalBaseExpense As Decimal, mode As SilaInvoiceExpenseAllocationMode, requireComplete As Boolean) As DataTable
         If lines Is Nothing Then Throw New ArgumentNullException(NameOf(lines))
         If totalBaseItems < 0D OrElse invoiceRate <= 0D Then Throw New InvalidOperationException("إجمالي المشتريات الأساسي أو صرفها غير صحيح.")
 
@@ -841,14 +841,14 @@ Public NotInheritable Class VelratoInvoiceExpenseService
     ''' Returns a copy carrying each line's cost before expenses, allocated expense, total and unit
     ''' cost. Deleted rows, zero-quantity lines and service lines receive no expense.
     ''' </summary>
-    Public Shared Function PreviewAllocation(lines As DataTable, totalBaseExpense As Decimal, mode As VelratoInvoiceExpenseAllocationMode, requireComplete As Boolean) As DataTable
+    Public Shared Function PreviewAllocation(lines As DataTable, totalBaseExpense As Decimal, mode As SilaInvoiceExpenseAllocationMode, requireComplete As Boolean) As DataTable
         If lines Is Nothing Then
             Throw New ArgumentNullException(NameOf(lines))
         End If
         If totalBaseExpense < 0D Then
             Throw New ArgumentOutOfRangeException(NameOf(totalBaseExpense))
         End If
-        If Not [Enum].IsDefined(GetType(VelratoInvoiceExpenseAllocationMode), mode) Then
+        If Not [Enum].IsDefined(GetType(SilaInvoiceExpenseAllocationMode), mode) Then
             Throw New ArgumentOutOfRangeException(NameOf(mode))
         End If
 
@@ -924,7 +924,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
             End If
             ' Manual amounts apply only in ByPercentage mode; in other modes the column is
             ' ignored.
-            Dim hasManualValue As Boolean = mode = VelratoInvoiceExpenseAllocationMode.ByPercentage AndAlso dt.Columns.Contains(SourceColumnManualExpenseAllocation) AndAlso Not line.IsNull(SourceColumnManualExpenseAllocation)
+            Dim hasManualValue As Boolean = mode = SilaInvoiceExpenseAllocationMode.ByPercentage AndAlso dt.Columns.Contains(SourceColumnManualExpenseAllocation) AndAlso Not line.IsNull(SourceColumnManualExpenseAllocation)
             Dim manualValue As Decimal
             If hasManualValue Then
                 manualValue = N(line, SourceColumnManualExpenseAllocation)
@@ -948,7 +948,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
             ' In ByPercentage mode, a percentage or manual amount on such a line is rejected
             ' rather than dropped silently.
             If weight <= 0D OrElse itemType = 1D Then
-                If mode = VelratoInvoiceExpenseAllocationMode.ByPercentage AndAlso (percentage > 0D OrElse (hasManualValue AndAlso manualValue > 0D)) Then
+                If mode = SilaInvoiceExpenseAllocationMode.ByPercentage AndAlso (percentage > 0D OrElse (hasManualValue AndAlso manualValue > 0D)) Then
                     Throw New InvalidOperationException("لا تُحمّل المصاريف على الخدمات أو الكمية الصفرية.")
                 End If
                 Continue For
@@ -961,9 +961,9 @@ Public NotInheritable Class VelratoInvoiceExpenseService
 
             Dim weightValue As Decimal = Nothing
             Select Case mode
-                Case VelratoInvoiceExpenseAllocationMode.ByBaseQuantity
+                Case SilaInvoiceExpenseAllocationMode.ByBaseQuantity
                     weightValue = weight
-                Case VelratoInvoiceExpenseAllocationMode.ByPercentage
+                Case SilaInvoiceExpenseAllocationMode.ByPercentage
                     weightValue = percentage
                 Case Else
                     ' Other modes weigh by AllocationWeight when it is supplied, otherwise by the
@@ -982,7 +982,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
             Return dt
         End If
 
-        If mode = VelratoInvoiceExpenseAllocationMode.ByPercentage Then
+        If mode = SilaInvoiceExpenseAllocationMode.ByPercentage Then
             AllocateManualInputs(eligible, weights, manualAmounts, totalBaseExpense, requireComplete)
         Else
             ' Without requireComplete, a zero total weight leaves everything unallocated instead
@@ -1092,7 +1092,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
     ''' Debits each output's store account with its share of every source and credits the sources.
     ''' The outputs' ExpenseAllocated must add up to all the sources.
     ''' </summary>
-    Public Shared Sub AppendManufacturingBatchExpenseJournal(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, qaid As Long, outputs As IEnumerable(Of VelratoManufacturingBatchOutput), baseCurrency As Long, Optional workOrderAmount As Decimal = 0D)
+    Public Shared Sub AppendManufacturingBatchExpenseJournal(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, qaid As Long, outputs As IEnumerable(Of SilaManufacturingBatchOutput), baseCurrency As Long, Optional workOrderAmount As Decimal = 0D)
         Dim headerRow = Header(con, tx, invoice, sheet)
         If N(headerRow, "FormType") <> 14D Then Throw New InvalidOperationException("دفتر المصاريف ليس تصنيعًا.")
         ' Outputs are sorted by OutputLineID so that split shares and leftover thousandths land on
@@ -1188,9 +1188,9 @@ Public NotInheritable Class VelratoInvoiceExpenseService
     ''' stay in step with AppendManufacturingBatchExpenseJournal. It fails if saved lines or source
     ''' journal lines have changed.
     ''' </summary>
-    Public Shared Function BuildSavedManufacturingExpenseJournal(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, outputs As IEnumerable(Of VelratoManufacturingBatchOutput), baseCurrency As Long) As List(Of VelratoManufacturingExpenseJournalRow)
+    Public Shared Function BuildSavedManufacturingExpenseJournal(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, outputs As IEnumerable(Of SilaManufacturingBatchOutput), baseCurrency As Long) As List(Of SilaManufacturingExpenseJournalRow)
         Dim orderedOutputs = outputs.OrderBy(Function(o) o.OutputLineID).ToList()
-        Dim legs As New List(Of VelratoManufacturingExpenseJournalRow)()
+        Dim legs As New List(Of SilaManufacturingExpenseJournalRow)()
         Dim allSources As New DataTable()
         Dim remainingOutputs() As Decimal
         ' Line sources ('L') come first, then the rest by SourceKind and SourceLineID.
@@ -1223,7 +1223,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
                 ' This follows the same leg rule as posting: line sources get a leg on every
                 ' positive share, other sources only where the account or center differs.
                 If shares(outputIndex) > 0D AndAlso (sourceKind = "L" OrElse productTree <> sourceTree OrElse orderedOutputs(outputIndex).CostCenterID <> sourceCenter) Then
-                    legs.Add(New VelratoManufacturingExpenseJournalRow With {.Role = 6, .OutputLineID = orderedOutputs(outputIndex).OutputLineID, .SourceKind = sourceKind, .SourceLineID = sourceLine, .TreeID = productTree, .CenterID = orderedOutputs(outputIndex).CostCenterID, .CurrencyID = baseCurrency, .Debit = shares(outputIndex)})
+                    legs.Add(New SilaManufacturingExpenseJournalRow With {.Role = 6, .OutputLineID = orderedOutputs(outputIndex).OutputLineID, .SourceKind = sourceKind, .SourceLineID = sourceLine, .TreeID = productTree, .CenterID = orderedOutputs(outputIndex).CostCenterID, .CurrencyID = baseCurrency, .Debit = shares(outputIndex)})
                     movedToProduct += shares(outputIndex)
                 End If
             Next
@@ -1234,7 +1234,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
                 If line Is Nothing OrElse Amount(line.CurrCredit * line.CurrSarf) <> totalAmount OrElse line.TreeID <> sourceTree Then
                     Throw New InvalidOperationException("تغير بند مصروف محفوظ؛ أعد اعتماد مذكرة مصدره أولًا.")
                 End If
-                legs.Add(New VelratoManufacturingExpenseJournalRow With {.Role = 7, .SourceKind = sourceKind, .SourceLineID = sourceLine, .TreeID = sourceTree, .CenterID = sourceCenter, .CurrencyID = line.CurrID, .ExchangeRate = line.CurrSarf, .Credit = totalAmount, .CurrencyCredit = line.CurrCredit})
+                legs.Add(New SilaManufacturingExpenseJournalRow With {.Role = 7, .SourceKind = sourceKind, .SourceLineID = sourceLine, .TreeID = sourceTree, .CenterID = sourceCenter, .CurrencyID = line.CurrID, .ExchangeRate = line.CurrSarf, .Credit = totalAmount, .CurrencyCredit = line.CurrCredit})
             Else
                 ' The source journal line must still exist, be approved, sit on the same account
                 ' and center, and have ma at least equal to the consumed amount.
@@ -1249,7 +1249,7 @@ Public NotInheritable Class VelratoInvoiceExpenseService
                     If Convert.ToInt32(cmd.ExecuteScalar()) <> 1 Then Throw New InvalidOperationException("مصدر مصروف سابق تغير أو لم يعد معتمدًا.")
                 End Using
                 If movedToProduct > 0D Then
-                    legs.Add(New VelratoManufacturingExpenseJournalRow With {.Role = 7, .SourceKind = sourceKind, .SourceLineID = sourceLine, .TreeID = sourceTree, .CenterID = sourceCenter, .CurrencyID = baseCurrency, .Credit = movedToProduct})
+                    legs.Add(New SilaManufacturingExpenseJournalRow With {.Role = 7, .SourceKind = sourceKind, .SourceLineID = sourceLine, .TreeID = sourceTree, .CenterID = sourceCenter, .CurrencyID = baseCurrency, .Credit = movedToProduct})
                 End If
             End If
         Next

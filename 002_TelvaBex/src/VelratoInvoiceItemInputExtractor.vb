@@ -25,7 +25,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
     ''' Success is set only when the normalised text is non-empty. StructuredItems is only assigned
     ''' when at least one row was parsed.
     ''' </summary>
-    Public Shared Function Extract(payload As VelratoInvoiceItemInputPayload, logContext As VelratoAiLogContext) As VelratoInvoiceItemInputExtractionResult
+    Public Shared Function Extract(payload As VelratoInvoiceItemInputPayload, logContext As SilaAiLogContext) As VelratoInvoiceItemInputExtractionResult
         Dim result As New VelratoInvoiceItemInputExtractionResult()
 
         If payload Is Nothing Then
@@ -133,7 +133,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
         Return result
     End Function
 
-    Public Shared Function TryExtractItemsWithAi(text As String, logContext As VelratoAiLogContext) As List(Of VelratoInvoiceExtractedItemLine)
+    Public Shared Function TryExtractItemsWithAi(text As String, logContext As SilaAiLogContext) As List(Of VelratoInvoiceExtractedItemLine)
         Dim inputText As String = (If(text, "")).Trim()
         If inputText = "" Then
             Return New List(Of VelratoInvoiceExtractedItemLine)()
@@ -145,7 +145,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
     ''' Any text around the outermost brackets is dropped before parsing. An "ERR:" reply or
     ''' malformed JSON yields an empty list, not an exception.
     ''' </summary>
-    Private Shared Function ParseAiJson(response As String, Optional logContext As VelratoAiLogContext = Nothing) As List(Of VelratoInvoiceExtractedItemLine)
+    Private Shared Function ParseAiJson(response As String, Optional logContext As SilaAiLogContext = Nothing) As List(Of VelratoInvoiceExtractedItemLine)
         Dim items As New List(Of VelratoInvoiceExtractedItemLine)()
         Dim json As String = (If(response, "")).Trim()
         If json = "" OrElse json.StartsWith("ERR:", StringComparison.OrdinalIgnoreCase) Then
@@ -206,7 +206,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
     ''' group and ends parsing, so nothing after it is read. Rows may span several lines and are
     ''' grouped until they look complete.
     ''' </summary>
-    Private Shared Function ParseInvoiceTableText(text As String, Optional logContext As VelratoAiLogContext = Nothing) As List(Of VelratoInvoiceExtractedItemLine)
+    Private Shared Function ParseInvoiceTableText(text As String, Optional logContext As SilaAiLogContext = Nothing) As List(Of VelratoInvoiceExtractedItemLine)
         Dim items As New List(Of VelratoInvoiceExtractedItemLine)()
         Dim normalized As String = NormalizeExtractedText(text)
         If normalized = "" Then Return items
@@ -257,7 +257,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
         Return items
     End Function
 
-    Private Shared Function ParseInvoiceTableRowGroup(lines As IEnumerable(Of String), Optional logContext As VelratoAiLogContext = Nothing) As VelratoInvoiceExtractedItemLine
+    Private Shared Function ParseInvoiceTableRowGroup(lines As IEnumerable(Of String), Optional logContext As SilaAiLogContext = Nothing) As VelratoInvoiceExtractedItemLine
         If lines Is Nothing Then Return Nothing
 
         Dim rowLines As New List(Of String)()
@@ -316,7 +316,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
         Return item
     End Function
 
-    Private Shared Function TryParseLooseInvoiceRowColumns(sourceLine As String, ByRef itemText As String, ByRef itemCode As String, ByRef quantity As Decimal, ByRef price As Decimal, ByRef total As Decimal, logContext As VelratoAiLogContext) As Boolean
+    Private Shared Function TryParseLooseInvoiceRowColumns(sourceLine As String, ByRef itemText As String, ByRef itemCode As String, ByRef quantity As Decimal, ByRef price As Decimal, ByRef total As Decimal, logContext As SilaAiLogContext) As Boolean
         itemText = ""
         itemCode = ""
         quantity = 1D
@@ -563,7 +563,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
         Return result
     End Function
 
-    Private Shared Function CleanInferredItemText(value As String, itemCode As String, quantity As Decimal, logContext As VelratoAiLogContext) As String
+    Private Shared Function CleanInferredItemText(value As String, itemCode As String, quantity As Decimal, logContext As SilaAiLogContext) As String
         Dim result As String = CleanItemText(value)
         If result = "" Then Return ""
 
@@ -586,7 +586,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
     ''' and the result is merged into the item. Values the item already had are kept unless they are
     ''' missing or inconsistent.
     ''' </summary>
-    Private Shared Sub ApplyInvoiceRowColumnInference(line As VelratoInvoiceExtractedItemLine, logContext As VelratoAiLogContext)
+    Private Shared Sub ApplyInvoiceRowColumnInference(line As VelratoInvoiceExtractedItemLine, logContext As SilaAiLogContext)
         If line Is Nothing Then Return
 
         Dim currentItemText As String = CleanItemText(line.ItemText)
@@ -664,7 +664,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
     ''' quantity syntax wins. Its quantity always overrides, and its price only fills a missing or
     ''' non-positive price.
     ''' </summary>
-    Private Shared Sub ApplyQuantitySyntaxCleanup(line As VelratoInvoiceExtractedItemLine, logContext As VelratoAiLogContext)
+    Private Shared Sub ApplyQuantitySyntaxCleanup(line As VelratoInvoiceExtractedItemLine, logContext As SilaAiLogContext)
         If line Is Nothing Then Return
 
         Dim quantitySources As New List(Of String)()
@@ -1013,7 +1013,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
     ''' Results of both parsers are concatenated, so a line that fits both yields two items. Nothing
     ''' here removes duplicates.
     ''' </summary>
-    Private Shared Function ParseTextItemRows(text As String, Optional logContext As VelratoAiLogContext = Nothing) As List(Of VelratoInvoiceExtractedItemLine)
+    Private Shared Function ParseTextItemRows(text As String, Optional logContext As SilaAiLogContext = Nothing) As List(Of VelratoInvoiceExtractedItemLine)
         Dim items As List(Of VelratoInvoiceExtractedItemLine) = ParseDelimitedLines(text)
         Dim quantityItems As List(Of VelratoInvoiceExtractedItemLine) = ParseSimpleQuantityList(text, logContext)
         If quantityItems.Count > 0 Then items.AddRange(quantityItems)
@@ -1081,7 +1081,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
         Return items
     End Function
 
-    Private Shared Function ParseSimpleQuantityList(text As String, Optional logContext As VelratoAiLogContext = Nothing) As List(Of VelratoInvoiceExtractedItemLine)
+    Private Shared Function ParseSimpleQuantityList(text As String, Optional logContext As SilaAiLogContext = Nothing) As List(Of VelratoInvoiceExtractedItemLine)
         Dim items As New List(Of VelratoInvoiceExtractedItemLine)()
         Dim normalized As String = NormalizeExtractedText(text)
         If normalized = "" Then Return items
@@ -1139,7 +1139,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
         Return items
     End Function
 
-    Private Shared Function ParseFlexibleQuantityList(text As String, Optional logContext As VelratoAiLogContext = Nothing) As List(Of VelratoInvoiceExtractedItemLine)
+    Private Shared Function ParseFlexibleQuantityList(text As String, Optional logContext As SilaAiLogContext = Nothing) As List(Of VelratoInvoiceExtractedItemLine)
         Dim items As New List(Of VelratoInvoiceExtractedItemLine)()
         Dim normalized As String = NormalizeExtractedText(text)
         If normalized = "" Then Return items
@@ -1170,7 +1170,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
     ''' is read as quantity N at price M, so "Mouse 2 x 5" gives quantity 2 and price 5, not
     ''' quantity 5.
     ''' </summary>
-    Private Shared Function ParseFlexibleQuantityLine(lineText As String, Optional logContext As VelratoAiLogContext = Nothing) As VelratoInvoiceExtractedItemLine
+    Private Shared Function ParseFlexibleQuantityLine(lineText As String, Optional logContext As SilaAiLogContext = Nothing) As VelratoInvoiceExtractedItemLine
         Dim line As String = (If(lineText, "")).Trim()
         If line = "" Then Return Nothing
 
@@ -1278,7 +1278,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
         Return "(?:[0-9]+(?:[\.,][0-9]+)?|صفر|واحد|واحدة|واحده|اثنين|اثنان|اثنتين|اثنتان|ثلاثة|ثلاثه|اربعة|أربعة|اربعه|خمسة|خمسه|ستة|سته|سبعة|سبعه|ثمانية|ثمانيه|تسعة|تسعه|عشرة|عشره)"
     End Function
 
-    Private Shared Function TryParseQuantityValue(value As String, ByRef quantity As Decimal, Optional logContext As VelratoAiLogContext = Nothing) As Boolean
+    Private Shared Function TryParseQuantityValue(value As String, ByRef quantity As Decimal, Optional logContext As SilaAiLogContext = Nothing) As Boolean
         quantity = 0D
         Dim quantityText As String = (If(value, "")).Trim()
         If quantityText = "" Then Return False
@@ -1296,7 +1296,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
         Return False
     End Function
 
-    Private Shared Sub LogInvoiceItemQuantityPattern(logContext As VelratoAiLogContext, patternName As String, source As String, quantity As Decimal)
+    Private Shared Sub LogInvoiceItemQuantityPattern(logContext As SilaAiLogContext, patternName As String, source As String, quantity As Decimal)
     End Sub
 
     Private Shared Function CleanItemTextAfterQuantityParse(value As String) As String
@@ -1340,7 +1340,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
     ''' The simple list parser runs before the table parser. Weak or failed OCR sets "ocr_failed",
     ''' but no usable paths returns an empty reason.
     ''' </summary>
-    Private Shared Function ExtractItemsFromImages(imagePaths As IEnumerable(Of String), logContext As VelratoAiLogContext, ByRef failureReason As String) As List(Of VelratoInvoiceExtractedItemLine)
+    Private Shared Function ExtractItemsFromImages(imagePaths As IEnumerable(Of String), logContext As SilaAiLogContext, ByRef failureReason As String) As List(Of VelratoInvoiceExtractedItemLine)
         failureReason = ""
         Dim paths As New List(Of String)()
         If imagePaths IsNot Nothing Then
@@ -1380,7 +1380,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
         Return New List(Of VelratoInvoiceExtractedItemLine)()
     End Function
 
-    Private Shared Sub LogImageFileDetails(imagePath As String, logContext As VelratoAiLogContext)
+    Private Shared Sub LogImageFileDetails(imagePath As String, logContext As SilaAiLogContext)
         Dim exists As Boolean = File.Exists(imagePath)
         Dim length As Long = 0
         Try
@@ -1396,7 +1396,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
         End Try
     End Sub
 
-    Private Shared Function TryExtractImagesTextWithTesseract(imagePaths As IEnumerable(Of String), logContext As VelratoAiLogContext) As String
+    Private Shared Function TryExtractImagesTextWithTesseract(imagePaths As IEnumerable(Of String), logContext As SilaAiLogContext) As String
         Dim tessDataPath As String = FindTessDataPath()
         If tessDataPath = "" Then Return ""
 
@@ -1463,7 +1463,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
         Return ""
     End Function
 
-    Private Shared Function TryExtractPdfText(filePath As String, logContext As VelratoAiLogContext) As String
+    Private Shared Function TryExtractPdfText(filePath As String, logContext As SilaAiLogContext) As String
         Try
             Using viewer As New PdfViewer()
                 viewer.LoadDocument(filePath)
@@ -1481,7 +1481,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
     ''' Pages go into a new unique temp folder that this method does not delete. The page count is
     ''' at least 1 and capped at maxPages. On failure the pages rendered so far are returned.
     ''' </summary>
-    Private Shared Function RenderPdfPagesToImages(filePath As String, maxPages As Integer, logContext As VelratoAiLogContext) As List(Of String)
+    Private Shared Function RenderPdfPagesToImages(filePath As String, maxPages As Integer, logContext As SilaAiLogContext) As List(Of String)
         Dim result As New List(Of String)()
         Try
             Dim folder As String = Path.Combine(Path.GetTempPath(), "VelratoInvoicePdfPages", Guid.NewGuid().ToString("N"))
@@ -1707,7 +1707,7 @@ Public NotInheritable Class VelratoInvoiceItemInputExtractor
         End Select
     End Function
 
-    Private Shared Sub LogRawTextCaptured(sourceType As String, text As String, logContext As VelratoAiLogContext)
+    Private Shared Sub LogRawTextCaptured(sourceType As String, text As String, logContext As SilaAiLogContext)
     End Sub
 
     ''' <summary>

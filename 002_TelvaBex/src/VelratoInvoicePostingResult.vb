@@ -23,7 +23,7 @@ Public NotInheritable Class VelratoInvoicePostingResult
     ''' <summary>
     ''' Starts as an empty list, so outputs can be added without a null check.
     ''' </summary>
-    Public Property ManufacturingOutputs As New List(Of VelratoManufacturingBatchOutput)
+    Public Property ManufacturingOutputs As New List(Of SilaManufacturingBatchOutput)
     Public Property EffectiveCorrection As Boolean
     Public Property EffectiveKnownPreviously As Boolean
     Public Property EffectiveDesiredApproved As Boolean
@@ -48,7 +48,7 @@ Public NotInheritable Class VelratoManufacturingEffectiveKnownResultException
     ''' request must not be Nothing. Its invoice and sheet IDs are copied here so the saved result
     ''' can still be found after the request is gone.
     ''' </summary>
-    Public Sub New(ByVal request As VelratoInvoicePostingRequest, ByVal revisionValue As String, ByVal inner As Exception)
+    Public Sub New(ByVal request As SilaInvoicePostingRequest, ByVal revisionValue As String, ByVal inner As Exception)
         MyBase.New("نتيجة تصحيح التصنيع مسجلة وتعذر التحقق من اكتمال قراءتها. لا تعِد إنشاءها؛ راجع النتيجة المحفوظة.", inner)
         Revision = revisionValue
         SourceFatoraID = request.FatoraID
@@ -67,7 +67,7 @@ Public NotInheritable Class VelratoManufacturingEffectiveCommitUnknownException
     Public ReadOnly Property SourceFatoraID As Long
     Public ReadOnly Property SourceSheetID As Long
 
-    Public Sub New(ByVal request As VelratoInvoicePostingRequest, ByVal revisionValue As String, ByVal inner As Exception)
+    Public Sub New(ByVal request As SilaInvoicePostingRequest, ByVal revisionValue As String, ByVal inner As Exception)
         MyBase.New("تعذر تأكيد نتيجة تصحيح التصنيع. لا تعِد إنشاءه؛ أعد قراءة النتيجة بهوية الطلب المحفوظة.", inner)
         Revision = revisionValue
         SourceFatoraID = request.FatoraID

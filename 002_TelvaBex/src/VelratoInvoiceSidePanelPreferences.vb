@@ -296,7 +296,7 @@ Friend NotInheritable Class VelratoInvoiceWindowPreferences
     ''' <summary>
     ''' Reads the stored size slot for pos or the other shell.
     ''' </summary>
-    Friend Shared Function TryRead(json As String, pos As Boolean, ByRef choice As VelratoInvoiceWindowChoice) As Boolean
+    Friend Shared Function TryRead(json As String, pos As Boolean, ByRef choice As SilaInvoiceWindowChoice) As Boolean
         choice = Nothing
         Dim root = Parse(json)
         If root Is Nothing Then Return False
@@ -324,7 +324,7 @@ Friend NotInheritable Class VelratoInvoiceWindowPreferences
     ''' <summary>
     ''' The document with the given slot replaced by <paramref name="choice"/>.
     ''' </summary>
-    Friend Shared Function WithChoice(json As String, pos As Boolean, choice As VelratoInvoiceWindowChoice) As String
+    Friend Shared Function WithChoice(json As String, pos As Boolean, choice As SilaInvoiceWindowChoice) As String
         ' An unreadable document is replaced by a new object. Otherwise the other slot and
         ' "posBooks" are kept. Sizes are not checked here; TryRead applies the limits later.
         Dim root = If(Parse(json), New JObject())
@@ -384,7 +384,7 @@ Friend NotInheritable Class VelratoInvoiceWindowPreferences
     ''' carries the stored flag.
     ''' </summary>
     Friend Shared Function Resolve(design As System.Drawing.Size, work As System.Drawing.Rectangle,
-                                   saved As Boolean, choice As VelratoInvoiceWindowChoice,
+                                   saved As Boolean, choice As SilaInvoiceWindowChoice,
                                    ByRef maximized As Boolean) As System.Drawing.Rectangle
         ' The stored maximized flag counts only when a stored size is used.
         maximized = saved AndAlso choice.Maximized

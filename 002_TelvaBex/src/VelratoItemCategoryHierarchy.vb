@@ -10,22 +10,22 @@ Imports System.Text.RegularExpressions
 ''' lookup throws ITEM_CATEGORY_NOT_FOUND for an unknown id instead of returning Nothing.
 ''' </summary>
 Public NotInheritable Class VelratoItemCategoryHierarchySnapshot
-    Private ReadOnly _records As Dictionary(Of Long, VelratoItemCategoryRecord)
-    Private ReadOnly _children As Dictionary(Of Long, List(Of VelratoItemCategoryRecord))
+    Private ReadOnly _records As Dictionary(Of Long, SilaItemCategoryRecord)
+    Private ReadOnly _children As Dictionary(Of Long, List(Of SilaItemCategoryRecord))
     Private ReadOnly _paths As Dictionary(Of Long, String)
 
-    Private Sub New(records As Dictionary(Of Long, VelratoItemCategoryRecord), children As Dictionary(Of Long, List(Of VelratoItemCategoryRecord)), paths As Dictionary(Of Long, String))
+    Private Sub New(records As Dictionary(Of Long, SilaItemCategoryRecord), children As Dictionary(Of Long, List(Of SilaItemCategoryRecord)), paths As Dictionary(Of Long, String))
         _records = records
         _children = children
         _paths = paths
     End Sub
 
-    Public Shared Function Create(source As IEnumerable(Of VelratoItemCategoryRecord)) As VelratoItemCategoryHierarchySnapshot
+    Public Shared Function Create(source As IEnumerable(Of SilaItemCategoryRecord)) As VelratoItemCategoryHierarchySnapshot
         If source Is Nothing Then
             Throw New ArgumentNullException(NameOf(source))
         End If
 
-        Dim records As New Dictionary(Of Long, VelratoItemCategoryRecord)()
+        Dim records As New Dictionary(Of Long, SilaItemCategoryRecord)()
         'Load every source row before establishing relationships so sorting never
         'depends on the order in which SQL returned the rows.
         For Each item In source
@@ -58,12 +58,12 @@ Public NotInheritable Class VelratoItemCategoryHierarchySnapshot
             ValidateAcyclic(categoryID, records, validationState)
         Next
 
-        Dim children As New Dictionary(Of Long, List(Of VelratoItemCategoryRecord))()
+        Dim children As New Dictionary(Of Long, List(Of SilaItemCategoryRecord))()
         For Each item In records.Values
             If item.ParentCategoryID IsNot Nothing Then
-                Dim bucket As List(Of VelratoItemCategoryRecord) = Nothing
+                Dim bucket As List(Of SilaItemCategoryRecord) = Nothing
                 If Not children.TryGetValue(item.ParentCategoryID.Value, bucket) Then
-                    bucket = New List(Of VelratoItemCategoryRecord)()
+                    bucket = New List(Of SilaItemCategoryRecord)()
                     children.Add(item.ParentCategoryID.Value, bucket)
                 End If
                 bucket.Add(item)
@@ -100,14 +100,14 @@ Public NotInheritable Class VelratoItemCategoryHierarchySnapshot
     ''' <summary>
     ''' Dictionary order is returned, not the child SortOrder.
     ''' </summary>
-    Public ReadOnly Property AllRecords As IEnumerable(Of VelratoItemCategoryRecord)
+    Public ReadOnly Property AllRecords As IEnumerable(Of SilaItemCategoryRecord)
         Get
             Return _records.Values
         End Get
     End Property
 
-    Public Function GetCategory(categoryID As Long) As VelratoItemCategoryRecord
-        Dim record As VelratoItemCategoryRecord = Nothing
+    Public Function GetCategory(categoryID As Long) As SilaItemCategoryRecord
+        Dim record As SilaItemCategoryRecord = Nothing
         If Not _records.TryGetValue(categoryID, record) Then
             Throw New InvalidOperationException("ITEM_CATEGORY_NOT_FOUND")
         End If
@@ -115,7 +115,7 @@ Public NotInheritable Class VelratoItemCategoryHierarchySnapshot
     End Function
 
     Public Function GetDisplayPath(categoryID As Long) As String
-        Dim record As VelratoItemCategoryRecord = Nothing
+        Dim record As SilaItemCategoryRecord = Nothing
         If Not _records.TryGetValue(categoryID, record) Then
             Throw New InvalidOperationException("ITEM_CATEGORY_NOT_FOUND")
         End If
@@ -135,7 +135,7 @@ Public NotInheritable Class VelratoItemCategoryHierarchySnapshot
         Return ids.AsReadOnly()
     End Function
 
-    Public Function ResolveByCodeOrFullPath(value As String) As VelratoItemCategoryRecord
+    Public Function ResolveByCodeOrFullPath(value As String) As SilaItemCategoryRecord
         Dim reference As String = If(value, "").Trim()
         If reference = "" Then
             Throw New InvalidOperationException("ITEM_CATEGORY_REFERENCE_REQUIRED")
@@ -198,7 +198,7 @@ Public NotInheritable Class VelratoItemCategoryHierarchySnapshot
     ''' </summary>
     Private Sub AddDescendants(categoryID As Long, target As List(Of Long))
         target.Add(categoryID)
-        Dim children As List(Of VelratoItemCategoryRecord) = Nothing
+        Dim children As List(Of SilaItemCategoryRecord) = Nothing
         If _children.TryGetValue(categoryID, children) Then
             For Each child In children
                 AddDescendants(child.CategoryID, target)
@@ -211,7 +211,7 @@ Public NotInheritable Class VelratoItemCategoryHierarchySnapshot
     ''' root. Meeting a state-1 entry again means the parent chain loops back on itself. Recursion
     ''' depth equals the chain length.
     ''' </summary>
-    Private Shared Sub ValidateAcyclic(categoryID As Long, records As Dictionary(Of Long, VelratoItemCategoryRecord), states As Dictionary(Of Long, Integer))
+    Private Shared Sub ValidateAcyclic(categoryID As Long, records As Dictionary(Of Long, SilaItemCategoryRecord), states As Dictionary(Of Long, Integer))
         Dim state As Integer = 0
         If states.TryGetValue(categoryID, state) Then
             If state = 1 Then
@@ -232,7 +232,7 @@ Public NotInheritable Class VelratoItemCategoryHierarchySnapshot
     ''' This depends on the cycle check having passed, since a looping chain would recurse without
     ''' end. For root "Food" and child "Drinks", the child's path is "Food / Drinks".
     ''' </summary>
-    Private Shared Function BuildPath(categoryID As Long, records As Dictionary(Of Long, VelratoItemCategoryRecord), paths As Dictionary(Of Long, String)) As String
+    Private Shared Function BuildPath(categoryID As Long, records As Dictionary(Of Long, SilaItemCategoryRecord), paths As Dictionary(Of Long, String)) As String
         Dim existing As String = Nothing
         If paths.TryGetValue(categoryID, existing) Then
             Return existing
@@ -264,13 +264,13 @@ Public NotInheritable Class VelratoItemCategoryHierarchyService
             Throw New InvalidOperationException("The supplied SQL transaction must belong to the supplied connection.")
         End If
 
-        Dim source As New List(Of VelratoItemCategoryRecord)()
+        Dim source As New List(Of SilaItemCategoryRecord)()
         ' Rows with Del not equal to 0, including NULL, are skipped. A deleted parent with live
         ' children makes the whole load fail as an orphan.
         Using command As New SqlCommand("SELECT CategoryID,CategoryCode,CategoryName,ParentCategoryID,IsActive,IsSystem,SortOrder FROM dbo.TblItemCategory WHERE Del=0 ORDER BY SortOrder,CategoryID", connection, transaction)
             Using reader = command.ExecuteReader()
                 While reader.Read()
-                    source.Add(New VelratoItemCategoryRecord(
+                    source.Add(New SilaItemCategoryRecord(
                                Convert.ToInt64(reader("CategoryID"), CultureInfo.InvariantCulture),
                                Convert.ToString(reader("CategoryCode"), CultureInfo.InvariantCulture),
                                Convert.ToString(reader("CategoryName"), CultureInfo.InvariantCulture),

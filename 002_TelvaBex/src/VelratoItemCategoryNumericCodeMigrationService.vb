@@ -56,7 +56,7 @@ Public NotInheritable Class VelratoItemCategoryNumericCodeMigrationService
         ' have finished the migration while this one waited.
         If HasFinalState(connection, transaction) Then
             ' SkippedCount reports the number of category rows, since none were changed.
-            Return New VelratoItemMasterMigrationResult With {.Status = VelratoItemMasterMigrationStatus.Skipped, .SkippedCount = ScalarInt(connection, transaction, "SELECT COUNT(*) FROM dbo.TblItemCategory"), .Message = "ITEM_CATEGORY_NUMERIC_CODE_MIGRATION_ALREADY_APPLIED"}
+            Return New VelratoItemMasterMigrationResult With {.Status = SilaItemMasterMigrationStatus.Skipped, .SkippedCount = ScalarInt(connection, transaction, "SELECT COUNT(*) FROM dbo.TblItemCategory"), .Message = "ITEM_CATEGORY_NUMERIC_CODE_MIGRATION_ALREADY_APPLIED"}
         End If
 
         RequireV2FinalSchema(connection, transaction)
@@ -83,7 +83,7 @@ Public NotInheritable Class VelratoItemCategoryNumericCodeMigrationService
         ' The full final-state check must pass before the caller commits. A failure here leaves
         ' the transaction for the caller to roll back.
         If Not HasFinalState(connection, transaction) Then Throw New InvalidOperationException("ITEM_CATEGORY_NUMERIC_CODE_FINAL_VALIDATION_FAILED")
-        Return New VelratoItemMasterMigrationResult With {.Status = VelratoItemMasterMigrationStatus.Migrated, .MigratedCount = snapshot.CategoryCount, .Message = "ITEM_CATEGORY_NUMERIC_CODE_MIGRATION_COMPLETED"}
+        Return New VelratoItemMasterMigrationResult With {.Status = SilaItemMasterMigrationStatus.Migrated, .MigratedCount = snapshot.CategoryCount, .Message = "ITEM_CATEGORY_NUMERIC_CODE_MIGRATION_COMPLETED"}
     End Function
 
     Private Shared Sub ConvertCodesDeterministically(connection As SqlConnection, transaction As SqlTransaction, categoryCount As Integer)

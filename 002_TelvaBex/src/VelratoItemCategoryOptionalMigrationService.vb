@@ -96,7 +96,7 @@ Public NotInheritable Class VelratoItemCategoryOptionalMigrationService
         ' skipped.
         If HasFinalState(connection, transaction) Then
             Return New VelratoItemMasterMigrationResult() With {
-                .Status = VelratoItemMasterMigrationStatus.Skipped,
+                .Status = SilaItemMasterMigrationStatus.Skipped,
                 .SkippedCount = ScalarInt(connection, transaction,
                     "SELECT COUNT(*) FROM dbo.TblItemCategory"),
                 .Message = "ITEM_CATEGORY_OPTIONAL_MIGRATION_ALREADY_APPLIED"
@@ -125,7 +125,7 @@ Public NotInheritable Class VelratoItemCategoryOptionalMigrationService
                         "ITEM_CATEGORY_OPTIONAL_LEGACY_UNGROUPED_REPAIR_FAILED")
                 End If
                 Return New VelratoItemMasterMigrationResult() With {
-                    .Status = VelratoItemMasterMigrationStatus.Migrated,
+                    .Status = SilaItemMasterMigrationStatus.Migrated,
                     .MigratedCount = ScalarInt(
                         connection, transaction,
                         "SELECT COUNT(*) FROM dbo.TblItemCategory"),
@@ -236,7 +236,7 @@ Public NotInheritable Class VelratoItemCategoryOptionalMigrationService
                 "ITEM_CATEGORY_OPTIONAL_FINAL_VALIDATION_FAILED")
         End If
         Return New VelratoItemMasterMigrationResult() With {
-            .Status = VelratoItemMasterMigrationStatus.Migrated,
+            .Status = SilaItemMasterMigrationStatus.Migrated,
             .MigratedCount = ScalarInt(connection, transaction,
                 "SELECT COUNT(*) FROM dbo.TblItemCategory"),
             .Message = "ITEM_CATEGORY_OPTIONAL_MIGRATION_COMPLETED"

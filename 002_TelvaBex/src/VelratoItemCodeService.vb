@@ -95,7 +95,7 @@ Public NotInheritable Class VelratoItemCodeService
             command.Parameters.Add("@ItemID", SqlDbType.BigInt).Value = If(itemId.HasValue, CType(itemId.Value, Object), DBNull.Value)
             Dim result As Object = command.ExecuteScalar()
             If result IsNot Nothing AndAlso result IsNot DBNull.Value Then
-                Return VelratoItemCodeValidationResult.Failure(VelratoItemCodeValidationStatus.Duplicate,
+                Return VelratoItemCodeValidationResult.Failure(SilaItemCodeValidationStatus.Duplicate,
                                                             validation.NormalizedCode,
                                                             "ITEM_CODE_DUPLICATE",
                                                             Convert.ToInt64(result, CultureInfo.InvariantCulture))

@@ -75,7 +75,7 @@ End Class
 
 Public NotInheritable Class VelratoItemCreationResult
 
-    Public Property Status As VelratoItemCreationStatus
+    Public Property Status As SilaItemCreationStatus
     Public Property ItemID As Long
     Public Property UnitID As Long
     Public Property ItemCode As String
@@ -91,7 +91,7 @@ Public NotInheritable Class VelratoItemCreationResult
     ''' </summary>
     Public ReadOnly Property IsSuccess As Boolean
         Get
-            Return Status = VelratoItemCreationStatus.Success
+            Return Status = SilaItemCreationStatus.Success
         End Get
     End Property
 
@@ -106,7 +106,7 @@ Public NotInheritable Class VelratoItemCreationResult
                                  Optional filterGroupID As Long? = Nothing,
                                  Optional filterClassificationID As Long? = Nothing) As VelratoItemCreationResult
         Return New VelratoItemCreationResult() With {
-            .Status = VelratoItemCreationStatus.Success,
+            .Status = SilaItemCreationStatus.Success,
             .ItemID = itemID,
             .UnitID = unitID,
             .ItemCode = If(itemCode, ""),
@@ -122,7 +122,7 @@ Public NotInheritable Class VelratoItemCreationResult
     ''' Nothing strings become "". ItemID, UnitID and ItemCode keep their defaults of 0, 0 and
     ''' Nothing, so callers should check Status before reading them.
     ''' </summary>
-    Public Shared Function Failure(status As VelratoItemCreationStatus,
+    Public Shared Function Failure(status As SilaItemCreationStatus,
                                    messageCode As String,
                                    userMessage As String,
                                    Optional diagnostic As String = "") As VelratoItemCreationResult

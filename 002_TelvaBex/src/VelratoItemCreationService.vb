@@ -6,7 +6,7 @@ Public NotInheritable Class VelratoItemCreationService
     End Sub
     Public Shared Function CreateItem(ByVal request As VelratoItemCreationRequest, ByVal connectionString As String) As VelratoItemCreationResult
         ' A blank connection string returns a failure result instead of throwing.
-        If String.IsNullOrWhiteSpace(connectionString) Then Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.Failed, "DATABASE_CONNECTION_REQUIRED", "تعذر قراءة اتصال قاعدة البيانات.", "")
+        If String.IsNullOrWhiteSpace(connectionString) Then Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.Failed, "DATABASE_CONNECTION_REQUIRED", "تعذر قراءة اتصال قاعدة البيانات.", "")
         Try
             Using connection As New SqlConnection(connectionString.Trim())
                 connection.Open()
@@ -123,7 +123,7 @@ Public NotInheritable Class VelratoItemCreationService
 
     Public Shared Function ValidateMasterSelection(ByVal request As VelratoItemCreationRequest, ByVal connectionString As String) As VelratoItemCreationResult
         If request Is Nothing Then Return FailureFor("CATEGORY_REQUIRED")
-        If String.IsNullOrWhiteSpace(connectionString) Then Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.Failed, "DATABASE_CONNECTION_REQUIRED", "تعذر قراءة اتصال قاعدة البيانات.", "")
+        If String.IsNullOrWhiteSpace(connectionString) Then Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.Failed, "DATABASE_CONNECTION_REQUIRED", "تعذر قراءة اتصال قاعدة البيانات.", "")
         Try
             Using connection As New SqlConnection(connectionString.Trim())
                 connection.Open()
@@ -151,9 +151,9 @@ Public NotInheritable Class VelratoItemCreationService
     ''' </summary>
     Public Shared Function CreateItemWithinTransaction(ByVal request As VelratoItemCreationRequest, ByVal connection As SqlConnection, ByVal transaction As SqlTransaction) As VelratoItemCreationResult
         ValidateDatabaseContext(connection, transaction)
-        If request Is Nothing Then Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.ValidationFailed, "ITEM_REQUEST_REQUIRED", "بيانات الصنف غير صالحة.", "")
+        If request Is Nothing Then Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.ValidationFailed, "ITEM_REQUEST_REQUIRED", "بيانات الصنف غير صالحة.", "")
         Dim itemName As String = NormalizeText(request.ItemName)
-        If itemName = "" Then Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.ValidationFailed, "ITEM_NAME_REQUIRED", "اسم الصنف مطلوب.", "")
+        If itemName = "" Then Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.ValidationFailed, "ITEM_NAME_REQUIRED", "اسم الصنف مطلوب.", "")
         Dim category As VelratoItemCreationService.MasterReference = Nothing
         ' With no ID, code or name, ResolveCategory returns Empty. Empty carries the same Saved
         ' result as a found category, so the item is stored with a null ItemCategoryID.
@@ -176,7 +176,7 @@ Public NotInheritable Class VelratoItemCreationService
             Try
                 itemCode = VelratoItemCodeService.ReserveNextCode(seriesID, connection, transaction)
             Catch ex As Exception
-                Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.Failed, "ITEM_CODE_RESERVATION_FAILED", "تعذر توليد كود الصنف.", ex.Message)
+                Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.Failed, "ITEM_CODE_RESERVATION_FAILED", "تعذر توليد كود الصنف.", ex.Message)
             End Try
         Else
             If Not SeriesAllowsManual(connection, transaction, seriesID) Then Return FailureFor("ITEM_CODE_MANUAL_NOT_ALLOWED")
@@ -264,7 +264,7 @@ Public NotInheritable Class VelratoItemCreationService
             If name = "" Then Continue For
             ' Extra units require a default unit. Blank rows were skipped above, so an item
             ' without a default unit can still pass with only blank extras.
-            If unitID <= 0 Then Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.ValidationFailed, "ITEM_UNIT_REQUIRES_DEFAULT", "حدد الوحدة الافتراضية قبل الوحدات الإضافية.", "")
+            If unitID <= 0 Then Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.ValidationFailed, "ITEM_UNIT_REQUIRES_DEFAULT", "حدد الوحدة الافتراضية قبل الوحدات الإضافية.", "")
             ' UnitKmia is stored as given, since the validation already required it to be greater
             ' than zero for every named unit.
             Dim newUnitID As Long = InsertRow(connection, transaction, "TblUnity", New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
@@ -307,10 +307,10 @@ Public NotInheritable Class VelratoItemCreationService
                 ' A fully blank extra row, with no name, no barcode and quantity 0, is ignored. A
                 ' row with a barcode or a nonzero quantity but no name is an error.
                 If NormalizeText(extraUnit.Barcode) = "" AndAlso extraUnit.UnitKmia = 0D Then Continue For
-                Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.ValidationFailed, "ITEM_UNIT_INVALID", "اكتب اسم الوحدة الإضافية.", "")
+                Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.ValidationFailed, "ITEM_UNIT_INVALID", "اكتب اسم الوحدة الإضافية.", "")
             End If
-            If extraUnit.UnitKmia <= 0D Then Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.ValidationFailed, "ITEM_UNIT_INVALID", "عبوة الوحدة [" & extraUnitName & "] يجب أن تكون أكبر من صفر.", "")
-            If Not unitNames.Add(extraUnitName) Then Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.ValidationFailed, "ITEM_UNIT_INVALID", "الوحدة [" & extraUnitName & "] مكررة لهذا الصنف.", "")
+            If extraUnit.UnitKmia <= 0D Then Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.ValidationFailed, "ITEM_UNIT_INVALID", "عبوة الوحدة [" & extraUnitName & "] يجب أن تكون أكبر من صفر.", "")
+            If Not unitNames.Add(extraUnitName) Then Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.ValidationFailed, "ITEM_UNIT_INVALID", "الوحدة [" & extraUnitName & "] مكررة لهذا الصنف.", "")
             Dim extraBarcode As String = NormalizeText(extraUnit.Barcode)
             If extraBarcode <> "" Then barcodes.Add(extraBarcode)
         Next
@@ -319,7 +319,7 @@ Public NotInheritable Class VelratoItemCreationService
         ' Additional entries equal to the default were already dropped and are not reported.
         Dim innerSeen As New HashSet(Of String)(StringComparer.Ordinal)
         For Each barcode As String In barcodes
-            If Not innerSeen.Add(barcode) Then Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.ValidationFailed, "ITEM_BARCODE_DUPLICATE", "رقم الباركود [" & barcode & "] مكرر لهذا الصنف.", "")
+            If Not innerSeen.Add(barcode) Then Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.ValidationFailed, "ITEM_BARCODE_DUPLICATE", "رقم الباركود [" & barcode & "] مكرر لهذا الصنف.", "")
         Next
         If request.CheckBarcodeUniqueness Then
             For Each barcode As String In barcodes
@@ -330,7 +330,7 @@ Public NotInheritable Class VelratoItemCreationService
                      "SELECT TOP(1) ItemID FROM dbo.TblBarcode WITH (UPDLOCK,HOLDLOCK) WHERE ItemBarcode=@barcode",
                      New SqlParameter("@barcode", SqlDbType.NVarChar, 4000) With {.Value = barcode})
                 If existing IsNot Nothing AndAlso existing IsNot DBNull.Value Then
-                    Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.ValidationFailed, "ITEM_BARCODE_DUPLICATE", "رقم الباركود [" & barcode & "] موجود مسبقاً للصنف رقم: [ " & Convert.ToString(existing, CultureInfo.InvariantCulture) & " ]", "")
+                    Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.ValidationFailed, "ITEM_BARCODE_DUPLICATE", "رقم الباركود [" & barcode & "] موجود مسبقاً للصنف رقم: [ " & Convert.ToString(existing, CultureInfo.InvariantCulture) & " ]", "")
                 End If
             Next
         End If
@@ -367,7 +367,7 @@ Public NotInheritable Class VelratoItemCreationService
             Case "ITEM_FILTER_CLASSIFICATION_GROUP_MISMATCH", "ITEM_FILTER_GROUP_NAME_MISMATCH", "ITEM_FILTER_CLASSIFICATION_NAME_MISMATCH"
                 Return FailureFor("ITEM_FILTER_DIMENSION_MISMATCH", ex.Message)
             Case Else
-                Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.Failed, "ITEM_FILTER_DIMENSION_RESOLUTION_FAILED", "تعذر التحقق من المجموعة والتصنيف.", ex.Message)
+                Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.Failed, "ITEM_FILTER_DIMENSION_RESOLUTION_FAILED", "تعذر التحقق من المجموعة والتصنيف.", ex.Message)
         End Select
     End Function
 
@@ -379,7 +379,7 @@ Public NotInheritable Class VelratoItemCreationService
         Try
             Dim snapshot As VelratoItemCategoryHierarchySnapshot = VelratoItemCategoryHierarchyService.Load(connection, transaction)
 
-            Dim record As VelratoItemCategoryRecord
+            Dim record As SilaItemCategoryRecord
             If requestedID.HasValue AndAlso requestedID.Value > 0 Then
                 record = snapshot.GetCategory(requestedID.Value)
             Else
@@ -435,8 +435,8 @@ Public NotInheritable Class VelratoItemCreationService
 
     Private Shared Function MapCodeValidation(ByVal result As VelratoItemCodeValidationResult) As VelratoItemCreationResult
         Select Case result.Status
-            Case VelratoItemCodeValidationStatus.TooLong : Return FailureFor("ITEM_CODE_TOO_LONG")
-            Case VelratoItemCodeValidationStatus.Duplicate : Return FailureFor("ITEM_CODE_DUPLICATE")
+            Case SilaItemCodeValidationStatus.TooLong : Return FailureFor("ITEM_CODE_TOO_LONG")
+            Case SilaItemCodeValidationStatus.Duplicate : Return FailureFor("ITEM_CODE_DUPLICATE")
             ' Every status other than TooLong and Duplicate is reported as ITEM_CODE_REQUIRED.
             Case Else : Return FailureFor("ITEM_CODE_REQUIRED")
         End Select
@@ -444,22 +444,22 @@ Public NotInheritable Class VelratoItemCreationService
 
     Private Shared Function FailureFor(ByVal code As String, Optional ByVal diagnostic As String = "") As VelratoItemCreationResult
         Select Case code
-            Case "CATEGORY_REQUIRED" : Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.ValidationFailed, code, "فئة الصنف مطلوبة.", diagnostic)
-            Case "CATEGORY_NOT_FOUND" : Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.MasterNotFound, code, "فئة الصنف غير موجودة.", diagnostic)
-            Case "CATEGORY_INACTIVE" : Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.MasterInactive, code, "فئة الصنف موقوفة.", diagnostic)
-            Case "CATEGORY_AMBIGUOUS" : Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.MasterAmbiguous, code, "اسم فئة الصنف غير محدد؛ استخدم الكود.", diagnostic)
-            Case "ITEM_CODE_DUPLICATE" : Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.DuplicateItemCode, code, "كود الصنف مستخدم مسبقاً.", diagnostic)
-            Case "ITEM_CODE_TOO_LONG" : Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.ValidationFailed, code, "كود الصنف يجب ألا يتجاوز 50 حرفاً.", diagnostic)
-            Case "ITEM_CODE_MANUAL_NOT_ALLOWED" : Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.ValidationFailed, code, "السلسلة المحددة لا تسمح بإدخال كود يدوي.", diagnostic)
-            Case "ITEM_CODE_SERIES_MISSING_OR_INACTIVE" : Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.MasterNotFound, code, "سلسلة أكواد الأصناف الافتراضية غير متاحة.", diagnostic)
-            Case "BARCODE_REQUIRES_UNIT" : Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.ValidationFailed, code, "لا يمكن حفظ الباركود دون وحدة افتراضية.", diagnostic)
-            Case "ITEM_FILTER_GROUP_REQUIRED_FOR_CLASSIFICATION" : Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.ValidationFailed, code, "اختر المجموعة قبل إدخال التصنيف.", diagnostic)
-            Case "ITEM_FILTER_DIMENSION_INACTIVE" : Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.MasterInactive, code, "المجموعة أو التصنيف موقوف.", diagnostic)
-            Case "ITEM_FILTER_DIMENSION_NOT_FOUND" : Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.MasterNotFound, code, "المجموعة أو التصنيف غير موجود.", diagnostic)
-            Case "ITEM_FILTER_DIMENSION_MISMATCH" : Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.MasterMismatch, code, "التصنيف لا يتبع المجموعة المختارة.", diagnostic)
+            Case "CATEGORY_REQUIRED" : Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.ValidationFailed, code, "فئة الصنف مطلوبة.", diagnostic)
+            Case "CATEGORY_NOT_FOUND" : Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.MasterNotFound, code, "فئة الصنف غير موجودة.", diagnostic)
+            Case "CATEGORY_INACTIVE" : Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.MasterInactive, code, "فئة الصنف موقوفة.", diagnostic)
+            Case "CATEGORY_AMBIGUOUS" : Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.MasterAmbiguous, code, "اسم فئة الصنف غير محدد؛ استخدم الكود.", diagnostic)
+            Case "ITEM_CODE_DUPLICATE" : Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.DuplicateItemCode, code, "كود الصنف مستخدم مسبقاً.", diagnostic)
+            Case "ITEM_CODE_TOO_LONG" : Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.ValidationFailed, code, "كود الصنف يجب ألا يتجاوز 50 حرفاً.", diagnostic)
+            Case "ITEM_CODE_MANUAL_NOT_ALLOWED" : Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.ValidationFailed, code, "السلسلة المحددة لا تسمح بإدخال كود يدوي.", diagnostic)
+            Case "ITEM_CODE_SERIES_MISSING_OR_INACTIVE" : Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.MasterNotFound, code, "سلسلة أكواد الأصناف الافتراضية غير متاحة.", diagnostic)
+            Case "BARCODE_REQUIRES_UNIT" : Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.ValidationFailed, code, "لا يمكن حفظ الباركود دون وحدة افتراضية.", diagnostic)
+            Case "ITEM_FILTER_GROUP_REQUIRED_FOR_CLASSIFICATION" : Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.ValidationFailed, code, "اختر المجموعة قبل إدخال التصنيف.", diagnostic)
+            Case "ITEM_FILTER_DIMENSION_INACTIVE" : Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.MasterInactive, code, "المجموعة أو التصنيف موقوف.", diagnostic)
+            Case "ITEM_FILTER_DIMENSION_NOT_FOUND" : Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.MasterNotFound, code, "المجموعة أو التصنيف غير موجود.", diagnostic)
+            Case "ITEM_FILTER_DIMENSION_MISMATCH" : Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.MasterMismatch, code, "التصنيف لا يتبع المجموعة المختارة.", diagnostic)
             ' Unknown codes still carry their own code but get the generic incomplete-data
             ' message.
-            Case Else : Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.ValidationFailed, code, "بيانات الصنف غير مكتملة.", diagnostic)
+            Case Else : Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.ValidationFailed, code, "بيانات الصنف غير مكتملة.", diagnostic)
         End Select
     End Function
 
@@ -603,7 +603,7 @@ Public NotInheritable Class VelratoItemCreationService
         If sqlException IsNot Nothing AndAlso (sqlException.Number = 2601 OrElse sqlException.Number = 2627) Then
             Return FailureFor("ITEM_CODE_DUPLICATE", ex.Message)
         End If
-        Return VelratoItemCreationResult.Failure(VelratoItemCreationStatus.Failed, "ITEM_CREATE_FAILED", "تعذر حفظ الصنف.", ex.Message)
+        Return VelratoItemCreationResult.Failure(SilaItemCreationStatus.Failed, "ITEM_CREATE_FAILED", "تعذر حفظ الصنف.", ex.Message)
     End Function
 
     Private Shared Function MapUpdateFailure(ByVal ex As Exception) As VelratoItemUpdateResult

@@ -1,5 +1,5 @@
 Public NotInheritable Class VelratoItemIdentifierResolutionDecision
-    Public Property Status As VelratoItemIdentifierResolutionStatus
+    Public Property Status As SilaItemIdentifierResolutionStatus
     Public Property SelectedItemID As Long?
     Public Property CandidateItemIDs As New List(Of Long)()
 End Class
@@ -30,25 +30,25 @@ Public NotInheritable Class VelratoItemIdentifierResolutionCore
             ' Ambiguous.
             If historicalItemID.HasValue AndAlso historicalItemID.Value > 0 AndAlso historicalItemID.Value <> candidates(0) Then
                 candidates.Add(historicalItemID.Value)
-                Return New VelratoItemIdentifierResolutionDecision With {.Status = VelratoItemIdentifierResolutionStatus.Ambiguous, .CandidateItemIDs = candidates}
+                Return New VelratoItemIdentifierResolutionDecision With {.Status = SilaItemIdentifierResolutionStatus.Ambiguous, .CandidateItemIDs = candidates}
             End If
-            Return New VelratoItemIdentifierResolutionDecision With {.Status = VelratoItemIdentifierResolutionStatus.CodeMatch, .SelectedItemID = candidates(0), .CandidateItemIDs = candidates}
+            Return New VelratoItemIdentifierResolutionDecision With {.Status = SilaItemIdentifierResolutionStatus.CodeMatch, .SelectedItemID = candidates(0), .CandidateItemIDs = candidates}
         End If
 
         If candidates.Count > 1 Then
             ' With several code matches, the historical ID is appended only if it is not already
             ' listed.
             If historicalItemID.HasValue AndAlso historicalItemID.Value > 0 AndAlso seen.Add(historicalItemID.Value) Then candidates.Add(historicalItemID.Value)
-            Return New VelratoItemIdentifierResolutionDecision With {.Status = VelratoItemIdentifierResolutionStatus.Ambiguous, .CandidateItemIDs = candidates}
+            Return New VelratoItemIdentifierResolutionDecision With {.Status = SilaItemIdentifierResolutionStatus.Ambiguous, .CandidateItemIDs = candidates}
         End If
 
         If historicalItemID.HasValue AndAlso historicalItemID.Value > 0 Then
             candidates.Add(historicalItemID.Value)
-            Return New VelratoItemIdentifierResolutionDecision With {.Status = VelratoItemIdentifierResolutionStatus.HistoricalNumberMatch, .SelectedItemID = historicalItemID, .CandidateItemIDs = candidates}
+            Return New VelratoItemIdentifierResolutionDecision With {.Status = SilaItemIdentifierResolutionStatus.HistoricalNumberMatch, .SelectedItemID = historicalItemID, .CandidateItemIDs = candidates}
         End If
 
         ' Reached only with no valid code ID and no positive historical ID, so the candidate list
         ' is empty.
-        Return New VelratoItemIdentifierResolutionDecision With {.Status = VelratoItemIdentifierResolutionStatus.NoMatch, .CandidateItemIDs = candidates}
+        Return New VelratoItemIdentifierResolutionDecision With {.Status = SilaItemIdentifierResolutionStatus.NoMatch, .CandidateItemIDs = candidates}
     End Function
 End Class

@@ -33,7 +33,7 @@ Public NotInheritable Class VelratoItemMasterDataService
         ' error.
         If digitCount < 1 OrElse digitCount > 50 Then
             Return VelratoItemCodeSeriesValidationResult.Failure(
-                VelratoItemCodeSeriesValidationStatus.DigitCountInvalid,
+                SilaItemCodeSeriesValidationStatus.DigitCountInvalid,
                 "ITEM_CODE_SERIES_DIGIT_COUNT_INVALID")
         End If
 
@@ -41,7 +41,7 @@ Public NotInheritable Class VelratoItemMasterDataService
         Dim normalizedSuffix As String = If(suffix, "")
         If nextNumber <= 0 Then
             Return VelratoItemCodeSeriesValidationResult.Failure(
-                VelratoItemCodeSeriesValidationStatus.NextNumberInvalid,
+                SilaItemCodeSeriesValidationStatus.NextNumberInvalid,
                 "ITEM_CODE_SERIES_NEXT_NUMBER_INVALID")
         End If
         ' nextNumber is positive here, so the width has no sign character.
@@ -51,7 +51,7 @@ Public NotInheritable Class VelratoItemMasterDataService
         ' 20-character affixes leave room for at most 10 digits.
         If normalizedPrefix.Length + Math.Max(digitCount, nextNumberWidth) + normalizedSuffix.Length > 50 Then
             Return VelratoItemCodeSeriesValidationResult.Failure(
-                VelratoItemCodeSeriesValidationStatus.CodeTooLong,
+                SilaItemCodeSeriesValidationStatus.CodeTooLong,
                 "ITEM_CODE_SERIES_CODE_TOO_LONG")
         End If
         Return VelratoItemCodeSeriesValidationResult.Success()
@@ -501,7 +501,7 @@ If(hasBranch, ",ISNULL(s.BranchID,0) AS BranchID," &
                                                       Dim duplicateValue As Object = duplicate.ExecuteScalar()
                                                       If duplicateValue IsNot Nothing AndAlso duplicateValue IsNot DBNull.Value Then
                                                           Return VelratoItemMasterSaveResult.Failure(
-                                                              VelratoItemMasterSaveStatus.DuplicateName, "STORE_NAME_DUPLICATE", value.StoreID)
+                                                              SilaItemMasterSaveStatus.DuplicateName, "STORE_NAME_DUPLICATE", value.StoreID)
                                                       End If
                                                   End Using
                                                   ' A null BranchID leaves the column out of the
@@ -935,9 +935,9 @@ ORDER BY CASE WHEN CategoryCode=@Code THEN 1 ELSE 2 END", connection, transactio
             Dim value As Object = command.ExecuteScalar()
             If value Is Nothing OrElse value Is DBNull.Value Then Return Nothing
             Return If(Convert.ToInt32(value, CultureInfo.InvariantCulture) = 1,
-                VelratoItemMasterSaveResult.Failure(VelratoItemMasterSaveStatus.DuplicateCode,
+                VelratoItemMasterSaveResult.Failure(SilaItemMasterSaveStatus.DuplicateCode,
                 "ITEM_CATEGORY_CODE_DUPLICATE", categoryID),
-                VelratoItemMasterSaveResult.Failure(VelratoItemMasterSaveStatus.DuplicateName,
+                VelratoItemMasterSaveResult.Failure(SilaItemMasterSaveStatus.DuplicateName,
                 "ITEM_CATEGORY_NAME_DUPLICATE", categoryID))
         End Using
     End Function
@@ -963,10 +963,10 @@ codeColumn & "=@Code OR " & nameColumn & "=@Name) ORDER BY CASE WHEN " & codeCol
                 value, CultureInfo.InvariantCulture) = 1
             Return If(isCodeDuplicate,
                 VelratoItemMasterSaveResult.Failure(
-                    VelratoItemMasterSaveStatus.DuplicateCode, entityCode & "_CODE_DUPLICATE",
+                    SilaItemMasterSaveStatus.DuplicateCode, entityCode & "_CODE_DUPLICATE",
                     entityID),
                 VelratoItemMasterSaveResult.Failure(
-                    VelratoItemMasterSaveStatus.DuplicateName, entityCode & "_NAME_DUPLICATE",
+                    SilaItemMasterSaveStatus.DuplicateName, entityCode & "_NAME_DUPLICATE",
                     entityID))
         End Using
     End Function
@@ -1153,15 +1153,15 @@ ORDER BY c.Depth OPTION(MAXRECURSION 200);", connection, transaction)
         If codeConstraint <> "" AndAlso
                 message.IndexOf(codeConstraint, StringComparison.OrdinalIgnoreCase) >= 0 Then
             Return VelratoItemMasterSaveResult.Failure(
-                VelratoItemMasterSaveStatus.DuplicateCode, entityCode & "_CODE_DUPLICATE", 0)
+                SilaItemMasterSaveStatus.DuplicateCode, entityCode & "_CODE_DUPLICATE", 0)
         End If
         If nameConstraint <> "" AndAlso
                 message.IndexOf(nameConstraint, StringComparison.OrdinalIgnoreCase) >= 0 Then
             Return VelratoItemMasterSaveResult.Failure(
-                VelratoItemMasterSaveStatus.DuplicateName, entityCode & "_NAME_DUPLICATE", 0)
+                SilaItemMasterSaveStatus.DuplicateName, entityCode & "_NAME_DUPLICATE", 0)
         End If
         Return VelratoItemMasterSaveResult.Failure(
-            VelratoItemMasterSaveStatus.DuplicateName, entityCode & "_NAME_DUPLICATE", 0)
+            SilaItemMasterSaveStatus.DuplicateName, entityCode & "_NAME_DUPLICATE", 0)
     End Function
 
     Private Shared Function IsDuplicate(ByVal ex As SqlException) As Boolean
@@ -1171,17 +1171,17 @@ ORDER BY c.Depth OPTION(MAXRECURSION 200);", connection, transaction)
     Private Shared Function InvalidResult(ByVal message As String,
         Optional ByVal entityID As Long = 0) As VelratoItemMasterSaveResult
         Return VelratoItemMasterSaveResult.Failure(
-            VelratoItemMasterSaveStatus.ValidationFailed, message, entityID)
+            SilaItemMasterSaveStatus.ValidationFailed, message, entityID)
     End Function
 
     Private Shared Function NotFoundResult(ByVal message As String,
         ByVal entityID As Long) As VelratoItemMasterSaveResult
-        Return VelratoItemMasterSaveResult.Failure(VelratoItemMasterSaveStatus.NotFound, message, entityID)
+        Return VelratoItemMasterSaveResult.Failure(SilaItemMasterSaveStatus.NotFound, message, entityID)
     End Function
 
     Private Shared Function ProtectedResult(ByVal message As String,
         ByVal entityID As Long) As VelratoItemMasterSaveResult
-        Return VelratoItemMasterSaveResult.Failure(VelratoItemMasterSaveStatus.Protected, message, entityID)
+        Return VelratoItemMasterSaveResult.Failure(SilaItemMasterSaveStatus.Protected, message, entityID)
     End Function
 
     Private Shared Function NormalizeCode(ByVal value As String) As String

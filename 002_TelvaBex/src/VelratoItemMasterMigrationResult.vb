@@ -2,7 +2,7 @@ Public Class VelratoItemMasterMigrationItemResult
     Public Property ItemID As Long
     Public Property LegacyDisplayName As String
     Public Property NormalizedDisplayName As String
-    Public Property Status As VelratoItemMasterMigrationStatus
+    Public Property Status As SilaItemMasterMigrationStatus
     Public Property Message As String
 End Class
 
@@ -10,7 +10,7 @@ End Class
 ''' Per-run totals, with one VelratoItemMasterMigrationItemResult per item in Items.
 ''' </summary>
 Public Class VelratoItemMasterMigrationResult
-    Public Property Status As VelratoItemMasterMigrationStatus
+    Public Property Status As SilaItemMasterMigrationStatus
     Public Property MigratedCount As Integer
     Public Property SkippedCount As Integer
     Public Property FailedCount As Integer

@@ -1,5 +1,5 @@
 Public NotInheritable Class VelratoItemMasterBackupPathResult
-    Inherits VelratoItemMasterStartupStepResult
+    Inherits SilaItemMasterStartupStepResult
 
     Public Property BackupPath As String = ""
 End Class
@@ -13,7 +13,7 @@ Public NotInheritable Class VelratoItemMasterMigrationRuntimeOptions
     Public Property ExecutablePath As String = ""
     Public Property RequiredAssemblyPaths As IEnumerable(Of String)
     Public Property ReleaseManifestPath As String = ""
-    Public Property BackupPathProvider As Func(Of VelratoItemMasterMigrationStartupRequest, VelratoItemMasterBackupPathResult)
+    Public Property BackupPathProvider As Func(Of SilaItemMasterMigrationStartupRequest, VelratoItemMasterBackupPathResult)
     Public Property ClearReadCaches As Action
     Public Property DiagnosticLogPathProvider As Func(Of String)
 End Class

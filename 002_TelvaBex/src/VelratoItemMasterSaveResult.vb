@@ -3,19 +3,19 @@
 ''' its status still reports success.
 ''' </summary>
 Public NotInheritable Class VelratoItemMasterSaveResult
-    Public Property Status As VelratoItemMasterSaveStatus
+    Public Property Status As SilaItemMasterSaveStatus
     Public Property EntityID As Long
     Public Property Message As String
 
     Public ReadOnly Property IsSuccess As Boolean
         Get
-            Return Status = VelratoItemMasterSaveStatus.Success
+            Return Status = SilaItemMasterSaveStatus.Success
         End Get
     End Property
 
     Public Shared Function Saved(entityID As Long) As VelratoItemMasterSaveResult
         Return New VelratoItemMasterSaveResult With {
-            .Status = VelratoItemMasterSaveStatus.Success,
+            .Status = SilaItemMasterSaveStatus.Success,
             .EntityID = entityID,
             .Message = ""
         }
@@ -25,7 +25,7 @@ Public NotInheritable Class VelratoItemMasterSaveResult
     ''' A Nothing message becomes "", so callers can show Message without a check. EntityID stays 0
     ''' unless the caller passes one.
     ''' </summary>
-    Public Shared Function Failure(status As VelratoItemMasterSaveStatus,
+    Public Shared Function Failure(status As SilaItemMasterSaveStatus,
                                     message As String,
                                     Optional entityID As Long = 0) As VelratoItemMasterSaveResult
         Return New VelratoItemMasterSaveResult With {
@@ -41,23 +41,23 @@ End Class
 ''' Nothing when built through these factories.
 ''' </summary>
 Public NotInheritable Class VelratoItemCodeSeriesValidationResult
-    Public Property Status As VelratoItemCodeSeriesValidationStatus
+    Public Property Status As SilaItemCodeSeriesValidationStatus
     Public Property Message As String
 
     Public ReadOnly Property IsValid As Boolean
         Get
-            Return Status = VelratoItemCodeSeriesValidationStatus.Valid
+            Return Status = SilaItemCodeSeriesValidationStatus.Valid
         End Get
     End Property
 
     Public Shared Function Success() As VelratoItemCodeSeriesValidationResult
         Return New VelratoItemCodeSeriesValidationResult With {
-            .Status = VelratoItemCodeSeriesValidationStatus.Valid,
+            .Status = SilaItemCodeSeriesValidationStatus.Valid,
             .Message = ""
         }
     End Function
 
-    Public Shared Function Failure(status As VelratoItemCodeSeriesValidationStatus,
+    Public Shared Function Failure(status As SilaItemCodeSeriesValidationStatus,
                                     message As String) As VelratoItemCodeSeriesValidationResult
         Return New VelratoItemCodeSeriesValidationResult With {
             .Status = status,
@@ -71,23 +71,23 @@ End Class
 ''' "".
 ''' </summary>
 Public NotInheritable Class VelratoItemSelectionValidationResult
-    Public Property Status As VelratoItemSelectionValidationStatus
+    Public Property Status As SilaItemSelectionValidationStatus
     Public Property Message As String
 
     Public ReadOnly Property IsValid As Boolean
         Get
-            Return Status = VelratoItemSelectionValidationStatus.Valid
+            Return Status = SilaItemSelectionValidationStatus.Valid
         End Get
     End Property
 
     Public Shared Function Success() As VelratoItemSelectionValidationResult
         Return New VelratoItemSelectionValidationResult With {
-            .Status = VelratoItemSelectionValidationStatus.Valid,
+            .Status = SilaItemSelectionValidationStatus.Valid,
             .Message = ""
         }
     End Function
 
-    Public Shared Function Failure(status As VelratoItemSelectionValidationStatus,
+    Public Shared Function Failure(status As SilaItemSelectionValidationStatus,
                                     message As String) As VelratoItemSelectionValidationResult
         Return New VelratoItemSelectionValidationResult With {
             .Status = status,
@@ -97,14 +97,14 @@ Public NotInheritable Class VelratoItemSelectionValidationResult
 End Class
 
 Public NotInheritable Class VelratoItemCodeValidationResult
-    Public Property Status As VelratoItemCodeValidationStatus
+    Public Property Status As SilaItemCodeValidationStatus
     Public Property NormalizedCode As String
     Public Property DuplicateItemID As Long
     Public Property Message As String
 
     Public ReadOnly Property IsValid As Boolean
         Get
-            Return Status = VelratoItemCodeValidationStatus.Valid
+            Return Status = SilaItemCodeValidationStatus.Valid
         End Get
     End Property
 
@@ -113,7 +113,7 @@ Public NotInheritable Class VelratoItemCodeValidationResult
     ''' </summary>
     Public Shared Function Success(normalizedCode As String) As VelratoItemCodeValidationResult
         Return New VelratoItemCodeValidationResult With {
-            .Status = VelratoItemCodeValidationStatus.Valid,
+            .Status = SilaItemCodeValidationStatus.Valid,
             .NormalizedCode = If(normalizedCode, ""),
             .Message = ""
         }
@@ -123,7 +123,7 @@ Public NotInheritable Class VelratoItemCodeValidationResult
     ''' The normalized code is kept on failure so the rejected value can still be shown.
     ''' DuplicateItemID is 0 unless a clashing item is given.
     ''' </summary>
-    Public Shared Function Failure(status As VelratoItemCodeValidationStatus,
+    Public Shared Function Failure(status As SilaItemCodeValidationStatus,
                                     normalizedCode As String,
                                     message As String,
                                     Optional duplicateItemID As Long = 0) As VelratoItemCodeValidationResult

@@ -111,7 +111,7 @@ Public NotInheritable Class VelratoItemSheetScopeViewMigrationService
             Throw New InvalidOperationException("ITEM_MASTER_SHEET_SCOPE_APPLOCK_FAILED")
         ' Checking again after the lock is taken means a run that waited behind one that already
         ' finished returns Skipped.
-        If Not IsMigrationRequired(connection, transaction) Then Return New VelratoItemMasterMigrationResult() With {.Status = VelratoItemMasterMigrationStatus.Skipped}
+        If Not IsMigrationRequired(connection, transaction) Then Return New VelratoItemMasterMigrationResult() With {.Status = SilaItemMasterMigrationStatus.Skipped}
 
         Dim failure As String = ReadinessFailure(connection, transaction)
         If failure <> "" Then Throw New InvalidOperationException(failure)
@@ -136,7 +136,7 @@ Public NotInheritable Class VelratoItemSheetScopeViewMigrationService
         If Not IsView(connection, transaction, SheetDefinitionsViewName) OrElse Not IsView(connection, transaction, SheetScopeViewName) Then Throw New InvalidOperationException("ITEM_SCHEMA_VIEW_MISSING: ViewItemEffectiveSheetScope")
         If ReferencesGroupScopeTable(connection, transaction, SheetDefinitionsViewName) OrElse ReferencesGroupScopeTable(connection, transaction, SheetScopeViewName) Then Throw New InvalidOperationException("ITEM_SCHEMA_VIEW_CONTRACT_INVALID: ViewItemEffectiveSheetScope")
         If Not HasMarker(connection, transaction, MigrationKey) Then Throw New InvalidOperationException("ITEM_MASTER_SHEET_SCOPE_MARKER_MISSING")
-        Return New VelratoItemMasterMigrationResult() With {.Status = VelratoItemMasterMigrationStatus.Migrated}
+        Return New VelratoItemMasterMigrationResult() With {.Status = SilaItemMasterMigrationStatus.Migrated}
     End Function
 
     Private Shared Sub ReplaceView(connection As SqlConnection,

@@ -7,34 +7,34 @@ Imports System.Threading
 ''' الأصناف غير المحذوفة في المخازن الفعلية للمستخدم.
 ''' </summary>
 Friend NotInheritable Class VelratoItemStockProvider
-    Inherits VelratoReportDatasetProvider
+    Inherits SilaReportDatasetProvider
 
     Public Overrides ReadOnly Property Id As String = "item_stock"
     Public Overrides ReadOnly Property ReportFlag As String = "BarItemMelsavel"
 
-    Public Overrides Function Describe(ctx As VelratoReportStudioContext) As VelratoReportDatasetMetadata
-        Dim meta As New VelratoReportDatasetMetadata With {
+    Public Overrides Function Describe(ctx As VelratoReportStudioContext) As SilaReportDatasetMetadata
+        Dim meta As New SilaReportDatasetMetadata With {
             .DatasetId = Id,
             .Title = "أرصدة الأصناف في المخازن",
             .Grain = "صنف في مخزن (TblStoreItem بعد تجميع صفوف الرصيد المخزّنة)",
             .Description = "الكمية المتاحة لكل صنف في كل مخزن فعلي من الرصيد المخزّن نفسه الذي تعرضه شاشة قيمة المخزون؛ رصيد حالي لا تاريخي."
         }
         meta.Notes.Add("النطاق هو نطاق تقرير قيمة المخزون الأصيل: الأصناف المحذوفة والخدمات والإضافات مستبعدة، والمخازن الفعلية فقط، مع مخزن المستخدم المقفل عند منع تغييره.")
-        meta.Dimensions.Add(New VelratoReportFieldMetadata With {.Key = "item_id", .Caption = "الصنف", .Type = "number"})
-        meta.Dimensions.Add(New VelratoReportFieldMetadata With {.Key = "item_name", .Caption = "اسم الصنف", .Type = "text"})
-        meta.Dimensions.Add(New VelratoReportFieldMetadata With {.Key = "item_code", .Caption = "كود الصنف", .Type = "text"})
-        meta.Dimensions.Add(New VelratoReportFieldMetadata With {.Key = "store_id", .Caption = "المخزن", .Type = "number"})
-        meta.Dimensions.Add(New VelratoReportFieldMetadata With {.Key = "store_name", .Caption = "اسم المخزن", .Type = "text"})
-        meta.Dimensions.Add(New VelratoReportFieldMetadata With {.Key = "item_type", .Caption = "طبيعة الصنف", .Type = "text"})
-        meta.Measures.Add(New VelratoReportFieldMetadata With {.Key = "quantity", .Caption = "الكمية بالوحدة الأساسية", .Type = "number", .Aggregates = {"sum"}.ToList(), .Unit = "base"})
-        meta.Measures.Add(New VelratoReportFieldMetadata With {.Key = "reorder_level", .Caption = "حد الطلب", .Type = "number", .Aggregates = {"max"}.ToList(), .Unit = "base"})
+        meta.Dimensions.Add(New SilaReportFieldMetadata With {.Key = "item_id", .Caption = "الصنف", .Type = "number"})
+        meta.Dimensions.Add(New SilaReportFieldMetadata With {.Key = "item_name", .Caption = "اسم الصنف", .Type = "text"})
+        meta.Dimensions.Add(New SilaReportFieldMetadata With {.Key = "item_code", .Caption = "كود الصنف", .Type = "text"})
+        meta.Dimensions.Add(New SilaReportFieldMetadata With {.Key = "store_id", .Caption = "المخزن", .Type = "number"})
+        meta.Dimensions.Add(New SilaReportFieldMetadata With {.Key = "store_name", .Caption = "اسم المخزن", .Type = "text"})
+        meta.Dimensions.Add(New SilaReportFieldMetadata With {.Key = "item_type", .Caption = "طبيعة الصنف", .Type = "text"})
+        meta.Measures.Add(New SilaReportFieldMetadata With {.Key = "quantity", .Caption = "الكمية بالوحدة الأساسية", .Type = "number", .Aggregates = {"sum"}.ToList(), .Unit = "base"})
+        meta.Measures.Add(New SilaReportFieldMetadata With {.Key = "reorder_level", .Caption = "حد الطلب", .Type = "number", .Aggregates = {"max"}.ToList(), .Unit = "base"})
         If VelratoInventoryReportQueryPolicy.CanViewAmounts() Then
-            meta.Measures.Add(New VelratoReportFieldMetadata With {.Key = "sale_price", .Caption = "سعر البيع بعملة الصنف", .Type = "number", .Aggregates = {"min", "max"}.ToList(), .Currency = "document"})
+            meta.Measures.Add(New SilaReportFieldMetadata With {.Key = "sale_price", .Caption = "سعر البيع بعملة الصنف", .Type = "number", .Aggregates = {"min", "max"}.ToList(), .Currency = "document"})
         Else
             meta.Notes.Add("سعر البيع مخفي لعدم صلاحية عرض المبالغ.")
         End If
-        meta.Params.Add(New VelratoReportFieldMetadata With {.Key = "item_id", .Caption = "الصنف", .Type = "number"})
-        meta.Params.Add(New VelratoReportFieldMetadata With {.Key = "store_id", .Caption = "المخزن", .Type = "number"})
+        meta.Params.Add(New SilaReportFieldMetadata With {.Key = "item_id", .Caption = "الصنف", .Type = "number"})
+        meta.Params.Add(New SilaReportFieldMetadata With {.Key = "store_id", .Caption = "المخزن", .Type = "number"})
         Return meta
     End Function
 
@@ -42,11 +42,11 @@ Friend NotInheritable Class VelratoItemStockProvider
     ''' Permission is checked before parameters are parsed. Both parameters are parsed before
     ''' returning, so errors for item_id and store_id are reported together, joined by " | ".
     ''' </summary>
-    Public Overrides Function Load(ctx As VelratoReportStudioContext, definition As VelratoReportDefinition, resolvedPeriod As KeyValuePair(Of Date, Date), token As CancellationToken, errors As List(Of String)) As VelratoReportProviderResult
-        If Not ctx.ReportAllowed(ReportFlag) Then Return VelratoReportProviderResult.Failed(VelratoReportProviderState.Denied, "لا تملك صلاحية تقرير قيمة المخزون.")
+    Public Overrides Function Load(ctx As VelratoReportStudioContext, definition As VelratoReportDefinition, resolvedPeriod As KeyValuePair(Of Date, Date), token As CancellationToken, errors As List(Of String)) As SilaReportProviderResult
+        If Not ctx.ReportAllowed(ReportFlag) Then Return SilaReportProviderResult.Failed(VelratoReportProviderState.Denied, "لا تملك صلاحية تقرير قيمة المخزون.")
         Dim itemId As Long? = VelratoReportDefinition.StrictLong(definition.Params, "item_id", errors)
         Dim storeId As Long? = VelratoReportDefinition.StrictLong(definition.Params, "store_id", errors)
-        If errors.Count > 0 Then Return VelratoReportProviderResult.Failed(VelratoReportProviderState.Invalid, String.Join(" | ", errors))
+        If errors.Count > 0 Then Return SilaReportProviderResult.Failed(VelratoReportProviderState.Invalid, String.Join(" | ", errors))
 
         Dim sb As New StringBuilder()
         sb.Append("SELECT a.ItemID AS item_id, a.ItemName AS item_name, ISNULL(a.ItemCode,N'') AS item_code, b.StoreID AS store_id, ")
@@ -71,13 +71,13 @@ Friend NotInheritable Class VelratoItemStockProvider
         ' With no user row, only actor 0 goes on, and it gets no store lock. A user row lacking
         ' either column is denied rather than left unrestricted.
         If (urow Is Nothing AndAlso ctx.Actor <> 0) OrElse (urow IsNot Nothing AndAlso (Not urow.Table.Columns.Contains("StoreID") OrElse Not urow.Table.Columns.Contains("ChangeStore"))) Then
-            Return VelratoReportProviderResult.Failed(VelratoReportProviderState.Denied, "تعذر التحقق من نطاق المخزن للمستخدم.")
+            Return SilaReportProviderResult.Failed(VelratoReportProviderState.Denied, "تعذر التحقق من نطاق المخزن للمستخدم.")
         End If
         Dim lockedStore As Long = If(urow Is Nothing, 0L, CLng(OBJ.ToDec(urow("StoreID"), Nothing)))
         ' A lock applies only when the user has a store and ChangeStore is 0. The locked store
         ' then replaces any requested store, and asking for a different one is rejected.
         If lockedStore > 0 AndAlso urow IsNot Nothing AndAlso OBJ.ToDec(urow("ChangeStore"), Nothing) = 0 Then
-            If storeId.HasValue AndAlso storeId.Value > 0 AndAlso storeId.Value <> lockedStore Then Return VelratoReportProviderResult.Failed(VelratoReportProviderState.Invalid, "المخزن مقفل على نطاق مستخدمك.")
+            If storeId.HasValue AndAlso storeId.Value > 0 AndAlso storeId.Value <> lockedStore Then Return SilaReportProviderResult.Failed(VelratoReportProviderState.Invalid, "المخزن مقفل على نطاق مستخدمك.")
             sb.Append(" AND b.StoreID=@LockedStore")
             ps.Add(New SqlParameter("@LockedStore", SqlDbType.BigInt) With {.Value = lockedStore})
         ElseIf storeId.HasValue AndAlso storeId.Value > 0 Then

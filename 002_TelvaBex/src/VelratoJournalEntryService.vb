@@ -43,13 +43,13 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' An open journal draft for this chat is tried first, so replies such as an amount or an
     ''' account name are taken even without a journal keyword.
     ''' </summary>
-    Public Shared Function TryProcessMessage(chatId As Long, userText As String, logContext As VelratoAiLogContext, ByRef result As VelratoProcessResult) As Boolean
+    Public Shared Function TryProcessMessage(chatId As Long, userText As String, logContext As SilaAiLogContext, ByRef result As SilaProcessResult) As Boolean
         result = Nothing
 
         Dim text = If(userText, "").Trim()
         If text = "" Then Return False
 
-        Dim pendingResult As VelratoProcessResult = Nothing
+        Dim pendingResult As SilaProcessResult = Nothing
         If TryContinuePendingDraft(chatId, text, logContext, pendingResult) Then
             result = pendingResult
             Return True
@@ -62,7 +62,7 @@ Public NotInheritable Class VelratoJournalEntryService
         ' A new draft needs a session and at least one visible journal sheet; see
         ' UserCanCreateJournal.
         If Not UserCanCreateJournal(logContext) Then
-            result = VelratoProcessResult.CreateFailure("لا تملك صلاحية إنشاء القيود المالية.", "")
+            result = SilaProcessResult.CreateFailure("لا تملك صلاحية إنشاء القيود المالية.", "")
             Return True
         End If
 
@@ -75,17 +75,17 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Builds a draft from the text with both accounts fixed by id. Returns False for empty
     ''' text, non-positive ids or the same id on both sides.
     ''' </summary>
-    Public Shared Function TryProcessDraftWithAccounts(chatId As Long, userText As String, debitAccountId As Integer, creditAccountId As Integer, logContext As VelratoAiLogContext, ByRef result As VelratoProcessResult) As Boolean
+    Public Shared Function TryProcessDraftWithAccounts(chatId As Long, userText As String, debitAccountId As Integer, creditAccountId As Integer, logContext As SilaAiLogContext, ByRef result As SilaProcessResult) As Boolean
         result = Nothing
         Dim text = If(userText, "").Trim()
         If text = "" OrElse debitAccountId <= 0 OrElse creditAccountId <= 0 OrElse debitAccountId = creditAccountId Then Return False
         If Not UserCanCreateJournal(logContext) Then
-            result = VelratoProcessResult.CreateFailure("لا تملك صلاحية إنشاء القيود المالية.", "")
+            result = SilaProcessResult.CreateFailure("لا تملك صلاحية إنشاء القيود المالية.", "")
             Return True
         End If
 
         Dim draft = BuildDraftFromText(chatId, text, logContext)
-        Dim lines = If(draft.Lines, New List(Of VelratoJournalEntryLineDraft))
+        Dim lines = If(draft.Lines, New List(Of SilaJournalEntryLineDraft))
         Dim debitLines = lines.FindAll(Function(line) line IsNot Nothing AndAlso String.Equals(line.Side, "debit", StringComparison.OrdinalIgnoreCase))
         Dim creditLines = lines.FindAll(Function(line) line IsNot Nothing AndAlso String.Equals(line.Side, "credit", StringComparison.OrdinalIgnoreCase))
 
@@ -95,9 +95,9 @@ Public NotInheritable Class VelratoJournalEntryService
         If lines.Count <> 2 OrElse debitLines.Count <> 1 OrElse creditLines.Count <> 1 Then
             Dim amount = ExtractAmount(NormalizeDigits(text))
             If amount <= 0D Then Return False
-            debitLines = New List(Of VelratoJournalEntryLineDraft) From {New VelratoJournalEntryLineDraft With {.Side = "debit", .Amount = amount, .Note = CleanJournalNote(text)}}
-            creditLines = New List(Of VelratoJournalEntryLineDraft) From {New VelratoJournalEntryLineDraft With {.Side = "credit", .Amount = amount, .Note = CleanJournalNote(text)}}
-            draft.Lines = New List(Of VelratoJournalEntryLineDraft) From {debitLines(0), creditLines(0)}
+            debitLines = New List(Of SilaJournalEntryLineDraft) From {New SilaJournalEntryLineDraft With {.Side = "debit", .Amount = amount, .Note = CleanJournalNote(text)}}
+            creditLines = New List(Of SilaJournalEntryLineDraft) From {New SilaJournalEntryLineDraft With {.Side = "credit", .Amount = amount, .Note = CleanJournalNote(text)}}
+            draft.Lines = New List(Of SilaJournalEntryLineDraft) From {debitLines(0), creditLines(0)}
         End If
 
         ' The tuples hold the line objects that sit in draft.Lines, so setting fields through
@@ -126,8 +126,8 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' stage behind a create button. Otherwise the usual flow runs and the advice text is
     ''' placed before its reply.
     ''' </summary>
-    Public Shared Function StartAdvisorDraft(chatId As Long, draft As VelratoJournalEntryDraft, adviceText As String, adviceOnly As Boolean, logContext As VelratoAiLogContext) As VelratoProcessResult
-        If draft Is Nothing Then Return VelratoProcessResult.CreateFailure("تعذر تجهيز مسودة القيد.", "")
+    Public Shared Function StartAdvisorDraft(chatId As Long, draft As SilaJournalEntryDraft, adviceText As String, adviceOnly As Boolean, logContext As SilaAiLogContext) As SilaProcessResult
+        If draft Is Nothing Then Return SilaProcessResult.CreateFailure("تعذر تجهيز مسودة القيد.", "")
         If draft.ChatId = 0 Then draft.ChatId = chatId
         If String.IsNullOrWhiteSpace(draft.OriginalText) Then draft.OriginalText = If(adviceText, "")
         NormalizeJournalDraftNote(draft, draft.OriginalText, logContext)
@@ -138,7 +138,7 @@ Public NotInheritable Class VelratoJournalEntryService
                 New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton("إنشاء هذا القيد", "journal_tpl_create|" & session.SessionId & "|journal_draft_edit|0", logContext)},
                 New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton("إلغاء", "journal_cancel|" & session.SessionId & "|journal_draft_edit|0", logContext)}
             }
-            Return VelratoProcessResult.CreateNeedUserPick(CombineAdvisorText(adviceText, "هل تريد إنشاء هذا القيد كمسودة؟"), New InlineKeyboardMarkup(buttons), session)
+            Return SilaProcessResult.CreateNeedUserPick(CombineAdvisorText(adviceText, "هل تريد إنشاء هذا القيد كمسودة؟"), New InlineKeyboardMarkup(buttons), session)
         End If
 
         Dim result = ContinueDraft(chatId, draft, logContext)
@@ -150,20 +150,20 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Handles button presses on journal messages. Each action checks the stage stored with the
     ''' session before acting.
     ''' </summary>
-    Public Shared Function ProcessJournalCallback(chatId As Long, callbackData As String, logContext As VelratoAiLogContext) As VelratoProcessResult
+    Public Shared Function ProcessJournalCallback(chatId As Long, callbackData As String, logContext As SilaAiLogContext) As SilaProcessResult
         Dim parts = If(callbackData, "").Split("|"c)
         ' Callback data has exactly four parts: action, session id, entity type and entity id.
         ' Anything else is rejected before the session lookup.
         If parts.Length <> 4 Then
-            Return VelratoProcessResult.CreateFailure("بيانات القيد غير صالحة.", "")
+            Return SilaProcessResult.CreateFailure("بيانات القيد غير صالحة.", "")
         End If
 
         Dim action = If(parts(0), "").Trim().ToLowerInvariant()
         Dim sessionId = If(parts(1), "").Trim()
-        Dim pending As VelratoPendingPlanSession = Nothing
+        Dim pending As SilaPendingPlanSession = Nothing
         Dim errors As String = ""
         If Not VelratoAiSessionStore.TryGetPendingPlan(sessionId, chatId, pending, errors) OrElse pending Is Nothing Then
-            Return VelratoProcessResult.CreateFailure("انتهت جلسة القيد. أرسل القيد مرة أخرى.", "")
+            Return SilaProcessResult.CreateFailure("انتهت جلسة القيد. أرسل القيد مرة أخرى.", "")
         End If
 
         ' The draft is rebuilt from the stored JSON on every click. A session whose JSON no
@@ -171,21 +171,21 @@ Public NotInheritable Class VelratoJournalEntryService
         Dim draft = DeserializeDraft(pending.PendingPlanJson)
         If draft Is Nothing Then
             VelratoAiSessionStore.RemovePendingPlan(sessionId)
-            Return VelratoProcessResult.CreateFailure("تعذر استرجاع مسودة القيد.", "")
+            Return SilaProcessResult.CreateFailure("تعذر استرجاع مسودة القيد.", "")
         End If
 
         Select Case action
             Case "journal_cancel", ShortCancelAction
                 VelratoAiSessionStore.RemovePendingPlan(sessionId)
-                Return VelratoProcessResult.CreateSuccess("تم إلغاء مسودة القيد المالي.", "", 0, "", "", "", "", "application/pdf")
+                Return SilaProcessResult.CreateSuccess("تم إلغاء مسودة القيد المالي.", "", 0, "", "", "", "", "application/pdf")
             Case "journal_edit"
                 SaveDraftSession(chatId, draft, PendingEdit, Nothing)
-                Return VelratoProcessResult.CreateSuccess("اكتب القيد مرة أخرى بالتعديل المطلوب، وسأكمل على نفس المسودة.", "", 0, "", "", "", "", "application/pdf")
+                Return SilaProcessResult.CreateSuccess("اكتب القيد مرة أخرى بالتعديل المطلوب، وسأكمل على نفس المسودة.", "", 0, "", "", "", "", "application/pdf")
             Case "journal_create_account", ShortCreateAccountAction
                 ' Account creation is accepted only while the session waits for an account
                 ' pick.
                 If Not String.Equals(If(pending.PendingEntityType, ""), PendingAccount, StringComparison.OrdinalIgnoreCase) Then
-                    Return VelratoProcessResult.CreateFailure("إنشاء الحساب متاح فقط عند اختيار حساب غير موجود في مسودة القيد.", "")
+                    Return SilaProcessResult.CreateFailure("إنشاء الحساب متاح فقط عند اختيار حساب غير موجود في مسودة القيد.", "")
                 End If
                 Return PromptJournalAccountParent(chatId, draft, logContext, False)
             Case "journal_choose_parent", ShortChooseParentAction
@@ -194,14 +194,14 @@ Public NotInheritable Class VelratoJournalEntryService
                 ' Creation runs only from the create-confirm stage, which
                 ' PromptJournalAccountCreateConfirmation sets.
                 If Not String.Equals(If(pending.PendingEntityType, ""), PendingAccountCreateConfirm, StringComparison.OrdinalIgnoreCase) Then
-                    Return VelratoProcessResult.CreateFailure("لم تصل جلسة إنشاء الحساب إلى مرحلة التأكيد.", "")
+                    Return SilaProcessResult.CreateFailure("لم تصل جلسة إنشاء الحساب إلى مرحلة التأكيد.", "")
                 End If
                 Return CreatePendingJournalAccount(chatId, draft, logContext)
             Case "journal_tpl_create"
                 ' This button comes from StartAdvisorDraft, which checks no permission itself,
                 ' so the check happens here.
                 If Not UserCanCreateJournal(logContext) Then
-                    Return VelratoProcessResult.CreateFailure("لا تملك صلاحية إنشاء القيود المالية.", "")
+                    Return SilaProcessResult.CreateFailure("لا تملك صلاحية إنشاء القيود المالية.", "")
                 End If
                 Return ContinueDraft(chatId, draft, logContext)
             Case "journal_confirm", "journal_post"
@@ -209,7 +209,7 @@ Public NotInheritable Class VelratoJournalEntryService
                 ' ContinueDraft reaches that stage only after the balance and validation
                 ' checks.
                 If Not String.Equals(If(pending.PendingEntityType, ""), PendingConfirm, StringComparison.OrdinalIgnoreCase) Then
-                    Return VelratoProcessResult.CreateFailure("هذا القيد لم يصل إلى مرحلة التأكيد.", "")
+                    Return SilaProcessResult.CreateFailure("هذا القيد لم يصل إلى مرحلة التأكيد.", "")
                 End If
                 Dim postNow = String.Equals(action, "journal_post", StringComparison.OrdinalIgnoreCase)
                 Dim validationMessage = ""
@@ -218,7 +218,7 @@ Public NotInheritable Class VelratoJournalEntryService
                 ' then returns to the edit stage.
                 If Not ValidateDraft(draft, validationMessage, logContext) Then
                     SaveDraftSession(chatId, draft, PendingEdit, Nothing)
-                    Return VelratoProcessResult.CreateFailure(validationMessage, "")
+                    Return SilaProcessResult.CreateFailure(validationMessage, "")
                 End If
 
                 Try
@@ -247,18 +247,18 @@ Public NotInheritable Class VelratoJournalEntryService
                     ' confirms the save and gives the PDF failure.
                     If pdfResult IsNot Nothing AndAlso File.Exists(pdfResult.DocumentPath) Then
                         msg.AppendLine("جاري إرسال PDF القيد...")
-                        Return VelratoProcessResult.CreateSuccess(msg.ToString().Trim(), "", 1, "journal_entry_saved", pdfResult.DocumentPath, msg.ToString().Trim(), pdfResult.DocumentFileName, "application/pdf")
+                        Return SilaProcessResult.CreateSuccess(msg.ToString().Trim(), "", 1, "journal_entry_saved", pdfResult.DocumentPath, msg.ToString().Trim(), pdfResult.DocumentFileName, "application/pdf")
                     End If
 
                     msg.AppendLine("تم حفظ القيد، لكن تعذر توليد PDF.")
                     If failureMessage <> "" Then msg.AppendLine(failureMessage)
-                    Return VelratoProcessResult.CreateSuccess(msg.ToString().Trim(), "", 1, "journal_entry_saved", "", "", "", "application/pdf")
+                    Return SilaProcessResult.CreateSuccess(msg.ToString().Trim(), "", 1, "journal_entry_saved", "", "", "", "application/pdf")
                 Catch ex As Exception
-                    Return VelratoProcessResult.CreateFailure("تعذر حفظ القيد المالي. لم يتم حفظ قيد ناقص.", ex.Message)
+                    Return SilaProcessResult.CreateFailure("تعذر حفظ القيد المالي. لم يتم حفظ قيد ناقص.", ex.Message)
                 End Try
 
             Case Else
-                Return VelratoProcessResult.CreateFailure("بيانات القيد غير صالحة.", "")
+                Return SilaProcessResult.CreateFailure("بيانات القيد غير صالحة.", "")
         End Select
     End Function
 
@@ -266,12 +266,12 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Applies a choice from a picker list to the stored draft, then continues the flow.
     ''' Unknown entity types fall through to ContinueDraft unchanged.
     ''' </summary>
-    Public Shared Function ProcessDraftPick(chatId As Long, pending As VelratoPendingPlanSession, entityType As String, entityId As Integer, logContext As VelratoAiLogContext) As VelratoProcessResult
-        If pending Is Nothing Then Return VelratoProcessResult.CreateFailure("انتهت جلسة الاختيار.", "")
+    Public Shared Function ProcessDraftPick(chatId As Long, pending As SilaPendingPlanSession, entityType As String, entityId As Integer, logContext As SilaAiLogContext) As SilaProcessResult
+        If pending Is Nothing Then Return SilaProcessResult.CreateFailure("انتهت جلسة الاختيار.", "")
         Dim draft = DeserializeDraft(pending.PendingPlanJson)
         If draft Is Nothing Then
             VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
-            Return VelratoProcessResult.CreateFailure("تعذر استرجاع مسودة القيد.", "")
+            Return SilaProcessResult.CreateFailure("تعذر استرجاع مسودة القيد.", "")
         End If
 
         Select Case If(entityType, "").Trim().ToLowerInvariant()
@@ -279,13 +279,13 @@ Public NotInheritable Class VelratoJournalEntryService
                 ' Permission is checked on the raw id before loading. LoadJournalSheetById
                 ' also goes through the permission-filtered sheet list.
                 If Not VelratoPermissionService.CanUseSheetForCurrentContext(entityId, logContext) Then
-                    Return VelratoProcessResult.CreateFailure("لا تملك صلاحية استخدام دفتر القيود المحدد.", "")
+                    Return SilaProcessResult.CreateFailure("لا تملك صلاحية استخدام دفتر القيود المحدد.", "")
                 End If
 
                 Dim sheet = LoadJournalSheetById(entityId, logContext)
-                If sheet Is Nothing Then Return VelratoProcessResult.CreateFailure("دفتر القيد المختار غير متاح.", "")
+                If sheet Is Nothing Then Return SilaProcessResult.CreateFailure("دفتر القيد المختار غير متاح.", "")
                 ' Must equal the document type LoadJournalSheets filters on.
-                If sheet.DocumentType <> 11 Then Return VelratoProcessResult.CreateFailure("دفتر القيد المختار غير صالح للقيود المالية.", "")
+                If sheet.DocumentType <> 11 Then Return SilaProcessResult.CreateFailure("دفتر القيد المختار غير صالح للقيود المالية.", "")
                 draft.SheetId = sheet.SheetId
                 draft.SheetName = sheet.SheetName
                 draft.SheetTblNoName = sheet.TblNoName
@@ -296,14 +296,14 @@ Public NotInheritable Class VelratoJournalEntryService
                 ' not among the stored options.
                 Dim lineIndex = If(option_ Is Nothing, draft.PendingLineIndex, SafeToInt(option_.Payload, draft.PendingLineIndex))
                 If lineIndex < 0 OrElse draft.Lines Is Nothing OrElse lineIndex >= draft.Lines.Count Then
-                    Return VelratoProcessResult.CreateFailure("تعذر تطبيق الحساب المختار على القيد.", "")
+                    Return SilaProcessResult.CreateFailure("تعذر تطبيق الحساب المختار على القيد.", "")
                 End If
 
                 Dim account = LoadAccountById(entityId, logContext)
                 ' Only leaf accounts, meaning accounts with no live children, may carry
                 ' journal amounts.
                 If account Is Nothing OrElse Not account.IsLeaf Then
-                    Return VelratoProcessResult.CreateFailure("يجب اختيار حساب تحليلي للقيد.", "")
+                    Return SilaProcessResult.CreateFailure("يجب اختيار حساب تحليلي للقيد.", "")
                 End If
 
                 ApplyAccount(draft.Lines(lineIndex), account)
@@ -316,12 +316,12 @@ Public NotInheritable Class VelratoJournalEntryService
                 Dim option_ = FindOption(pending, entityType, entityId)
                 Dim lineIndex = If(option_ Is Nothing, draft.PendingLineIndex, SafeToInt(option_.Payload, draft.PendingLineIndex))
                 If lineIndex < 0 OrElse draft.Lines Is Nothing OrElse lineIndex >= draft.Lines.Count Then
-                    Return VelratoProcessResult.CreateFailure("تعذر تحديد سطر الحساب المطلوب إنشاؤه.", "")
+                    Return SilaProcessResult.CreateFailure("تعذر تحديد سطر الحساب المطلوب إنشاؤه.", "")
                 End If
 
                 Dim parent = VelratoAccountEntryService.LoadParent(entityId, logContext)
                 If parent Is Nothing OrElse parent.TreeId <= 0 Then
-                    Return VelratoProcessResult.CreateFailure("الحساب الأب المختار غير متاح.", "")
+                    Return SilaProcessResult.CreateFailure("الحساب الأب المختار غير متاح.", "")
                 End If
 
                 ' A manual parent pick goes straight to the confirmation step. No account is
@@ -359,10 +359,10 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' stage. Text naming another task, such as a receipt, invoice, report, statement or print,
     ''' without a journal word is left for other handlers.
     ''' </summary>
-    Private Shared Function TryContinuePendingDraft(chatId As Long, userText As String, logContext As VelratoAiLogContext, ByRef result As VelratoProcessResult) As Boolean
+    Private Shared Function TryContinuePendingDraft(chatId As Long, userText As String, logContext As SilaAiLogContext, ByRef result As SilaProcessResult) As Boolean
         result = Nothing
 
-        Dim pending As VelratoPendingPlanSession = Nothing
+        Dim pending As SilaPendingPlanSession = Nothing
         Dim errors As String = ""
         If Not VelratoAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pending, errors) OrElse pending Is Nothing Then
             Return False
@@ -406,7 +406,7 @@ Public NotInheritable Class VelratoJournalEntryService
                 ' other text re-runs the flow and shows the confirmation again.
                 If IsCancelText(userText) Then
                     VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
-                    result = VelratoProcessResult.CreateSuccess("تم إلغاء مسودة القيد المالي.", "", 0, "", "", "", "", "application/pdf")
+                    result = SilaProcessResult.CreateSuccess("تم إلغاء مسودة القيد المالي.", "", 0, "", "", "", "", "application/pdf")
                     Return True
                 End If
         End Select
@@ -420,17 +420,17 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' line amount, a line account, balance, validation, then the save confirmation. Each stop
     ''' saves the draft under the stage that the next reply or button expects.
     ''' </summary>
-    Private Shared Function ContinueDraft(chatId As Long, draft As VelratoJournalEntryDraft, logContext As VelratoAiLogContext) As VelratoProcessResult
-        If draft Is Nothing Then Return VelratoProcessResult.CreateFailure("مسودة القيد غير صالحة.", "")
+    Private Shared Function ContinueDraft(chatId As Long, draft As SilaJournalEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
+        If draft Is Nothing Then Return SilaProcessResult.CreateFailure("مسودة القيد غير صالحة.", "")
         If draft.ChatId = 0 Then draft.ChatId = chatId
         NormalizeJournalDraftNote(draft, draft.OriginalText, logContext)
 
         If draft.SheetId <= 0 Then
             Dim sheets = LoadJournalSheets(logContext)
-            If sheets.Count = 0 Then Return VelratoProcessResult.CreateFailure("لا يوجد دفتر قيود مالية متاح لهذا المستخدم.", "")
+            If sheets.Count = 0 Then Return SilaProcessResult.CreateFailure("لا يوجد دفتر قيود مالية متاح لهذا المستخدم.", "")
             ' A single visible sheet is taken as is. On web turns PickDefaultJournalSheet may
             ' choose one. Otherwise, or when it returns Nothing, the user picks from a list.
-            Dim defaultSheet As VelratoJournalSheetInfo = If(sheets.Count = 1, sheets(0), (If(VelratoAssistantGateway.IsWebTurn, PickDefaultJournalSheet(sheets, draft.OriginalText), Nothing)))
+            Dim defaultSheet As SilaJournalSheetInfo = If(sheets.Count = 1, sheets(0), (If(VelratoAssistantGateway.IsWebTurn, PickDefaultJournalSheet(sheets, draft.OriginalText), Nothing)))
             If defaultSheet IsNot Nothing Then
                 draft.SheetId = defaultSheet.SheetId
                 draft.SheetName = defaultSheet.SheetName
@@ -439,14 +439,14 @@ Public NotInheritable Class VelratoJournalEntryService
                 Dim options = BuildSheetOptions(sheets)
                 Dim session = SaveDraftSession(chatId, draft, PendingSheet, options)
                 Dim markup = VelratoTelegramInlinePicker.BuildPicker(session.SessionId, PendingSheet, options, logContext)
-                Return VelratoProcessResult.CreateNeedUserPick("اختر دفتر القيد المالي:", markup, session)
+                Return SilaProcessResult.CreateNeedUserPick("اختر دفتر القيد المالي:", markup, session)
             End If
         End If
 
         ' With no parsed lines, the draft waits in the edit stage for the user to write them.
         If draft.Lines Is Nothing OrElse draft.Lines.Count = 0 Then
             SaveDraftSession(chatId, draft, PendingEdit, Nothing)
-            Return VelratoProcessResult.CreateSuccess("اكتب سطور القيد، مثل: مدين مصروف كهرباء 500 دائن الخزينة الرئيسية 500", "", 0, "", "", "", "", "application/pdf")
+            Return SilaProcessResult.CreateSuccess("اكتب سطور القيد، مثل: مدين مصروف كهرباء 500 دائن الخزينة الرئيسية 500", "", 0, "", "", "", "", "application/pdf")
         End If
 
         For i = 0 To draft.Lines.Count - 1
@@ -458,7 +458,7 @@ Public NotInheritable Class VelratoJournalEntryService
             If line.Amount <= 0D Then
                 draft.PendingLineIndex = i
                 SaveDraftSession(chatId, draft, PendingAmount, Nothing)
-                Return VelratoProcessResult.CreateSuccess("ما قيمة السطر رقم " & (i + 1).ToString(CultureInfo.InvariantCulture) & " في القيد؟", "", 0, "", "", "", "", "application/pdf")
+                Return SilaProcessResult.CreateSuccess("ما قيمة السطر رقم " & (i + 1).ToString(CultureInfo.InvariantCulture) & " في القيد؟", "", 0, "", "", "", "", "application/pdf")
             End If
 
             ' ResolveLineAccount sets the account when the search is unambiguous. Otherwise
@@ -485,21 +485,21 @@ Public NotInheritable Class VelratoJournalEntryService
                             New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton("إنشاء حساب جديد", "jca|" & session.SessionId & "|a|0", logContext)},
                             New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton("إلغاء", "jc|" & session.SessionId & "|a|0", logContext)}
                         }
-                        Return VelratoProcessResult.CreateNeedUserPick(label & vbCrLf &
+                        Return SilaProcessResult.CreateNeedUserPick(label & vbCrLf &
                                                                    "لم أجد حساباً تحليلياً مطابقاً لـ «" & line.AccountText & "»." & vbCrLf &
                                                                    "يمكنك كتابة اسم حساب موجود، أو إنشاء حساب جديد بعد اختيار الحساب الأب والتأكيد.",
                                                                    New InlineKeyboardMarkup(createButtons), session)
                     End If
-                    Return VelratoProcessResult.CreateSuccess(label & vbCrLf &
+                    Return SilaProcessResult.CreateSuccess(label & vbCrLf &
                                                           "لم أجد حساباً تحليلياً مطابقاً لـ «" & line.AccountText & "». اكتب اسم الحساب الصحيح.", "", 0, "", "", "", "", "application/pdf")
                 End If
                 If line.PreferCreateAccount AndAlso VelratoAccountEntryService.CanCreateAccounts(logContext) Then
-                    Return VelratoProcessResult.CreateNeedUserPick(label & vbCrLf &
+                    Return SilaProcessResult.CreateNeedUserPick(label & vbCrLf &
                                                                "وجدت حسابات قريبة، لكن الطلب يبدو حساباً جديداً: «" & line.AccountText & "»." & vbCrLf &
                                                                "اختر حساباً موجوداً أو اضغط إنشاء حساب جديد.",
                                                                markup, session)
                 End If
-                Return VelratoProcessResult.CreateNeedUserPick(label, markup, session)
+                Return SilaProcessResult.CreateNeedUserPick(label, markup, session)
             End If
         Next
 
@@ -511,13 +511,13 @@ Public NotInheritable Class VelratoJournalEntryService
         ' IsBalanced runs before ValidateDraft, so an unbalanced draft reports its two totals.
         If Not IsBalanced(draft, balanceMessage, logContext) Then
             SaveDraftSession(chatId, draft, PendingEdit, Nothing)
-            Return VelratoProcessResult.CreateFailure(balanceMessage & vbCrLf & "اكتب القيد مرة أخرى بعد التصحيح.", "")
+            Return SilaProcessResult.CreateFailure(balanceMessage & vbCrLf & "اكتب القيد مرة أخرى بعد التصحيح.", "")
         End If
 
         Dim validation = ""
         If Not ValidateDraft(draft, validation, logContext) Then
             SaveDraftSession(chatId, draft, PendingEdit, Nothing)
-            Return VelratoProcessResult.CreateFailure(validation, "")
+            Return SilaProcessResult.CreateFailure(validation, "")
         End If
 
         ' The session stage, not the callback action alone, decides whether saving is allowed
@@ -529,15 +529,15 @@ Public NotInheritable Class VelratoJournalEntryService
             New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton("تعديل القيد", "journal_edit|" & confirmSession.SessionId & "|journal_draft_confirm|0", logContext)},
             New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton("إلغاء", "journal_cancel|" & confirmSession.SessionId & "|journal_draft_confirm|0", logContext)}
         }
-        Return VelratoProcessResult.CreateNeedUserPick(BuildConfirmationMessage(draft), New InlineKeyboardMarkup(confirmButtons), confirmSession)
+        Return SilaProcessResult.CreateNeedUserPick(BuildConfirmationMessage(draft), New InlineKeyboardMarkup(confirmButtons), confirmSession)
     End Function
 
     ''' <summary>
     ''' The note set here from the text is replaced at once by the generated summary in
     ''' NormalizeJournalDraftNote.
     ''' </summary>
-    Private Shared Function BuildDraftFromText(chatId As Long, text As String, logContext As VelratoAiLogContext) As VelratoJournalEntryDraft
-        Dim draft As New VelratoJournalEntryDraft With {
+    Private Shared Function BuildDraftFromText(chatId As Long, text As String, logContext As SilaAiLogContext) As SilaJournalEntryDraft
+        Dim draft As New SilaJournalEntryDraft With {
             .ChatId = chatId,
             .OriginalText = If(text, "").Trim(),
             .Note = CleanJournalNote(text),
@@ -553,8 +553,8 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' then one sentence with both words. Only when the text holds an amount are the على...من,
     ''' من...إلى and X من Y patterns tried.
     ''' </summary>
-    Private Shared Function ParseJournalLines(text As String, logContext As VelratoAiLogContext) As List(Of VelratoJournalEntryLineDraft)
-        Dim lines As New List(Of VelratoJournalEntryLineDraft)
+    Private Shared Function ParseJournalLines(text As String, logContext As SilaAiLogContext) As List(Of SilaJournalEntryLineDraft)
+        Dim lines As New List(Of SilaJournalEntryLineDraft)
         Dim normalized = NormalizeDigits(If(text, "")).Replace(vbCrLf, vbLf).Trim()
         Dim rows = normalized.Split(New Char() {ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
 
@@ -580,20 +580,20 @@ Public NotInheritable Class VelratoJournalEntryService
         Dim debitText = ""
         Dim creditText = ""
         If TryParseAlaMinPattern(oneLine, debitText, creditText) Then
-            lines.Add(New VelratoJournalEntryLineDraft With {.Side = "debit", .AccountText = CleanAccountText(debitText), .Amount = amount, .Note = CleanJournalNote(oneLine)})
-            lines.Add(New VelratoJournalEntryLineDraft With {.Side = "credit", .AccountText = CleanAccountText(creditText), .Amount = amount, .Note = CleanJournalNote(oneLine)})
+            lines.Add(New SilaJournalEntryLineDraft With {.Side = "debit", .AccountText = CleanAccountText(debitText), .Amount = amount, .Note = CleanJournalNote(oneLine)})
+            lines.Add(New SilaJournalEntryLineDraft With {.Side = "credit", .AccountText = CleanAccountText(creditText), .Amount = amount, .Note = CleanJournalNote(oneLine)})
             Return lines
         End If
 
         If TryParseMinIlaPattern(oneLine, debitText, creditText) Then
-            lines.Add(New VelratoJournalEntryLineDraft With {.Side = "debit", .AccountText = CleanAccountText(debitText), .Amount = amount, .Note = CleanJournalNote(oneLine)})
-            lines.Add(New VelratoJournalEntryLineDraft With {.Side = "credit", .AccountText = CleanAccountText(creditText), .Amount = amount, .Note = CleanJournalNote(oneLine)})
+            lines.Add(New SilaJournalEntryLineDraft With {.Side = "debit", .AccountText = CleanAccountText(debitText), .Amount = amount, .Note = CleanJournalNote(oneLine)})
+            lines.Add(New SilaJournalEntryLineDraft With {.Side = "credit", .AccountText = CleanAccountText(creditText), .Amount = amount, .Note = CleanJournalNote(oneLine)})
             Return lines
         End If
 
         If TryParseExpenseFromPattern(oneLine, debitText, creditText) Then
-            lines.Add(New VelratoJournalEntryLineDraft With {.Side = "debit", .AccountText = CleanAccountText(debitText), .Amount = amount, .Note = CleanJournalNote(oneLine)})
-            lines.Add(New VelratoJournalEntryLineDraft With {.Side = "credit", .AccountText = CleanAccountText(creditText), .Amount = amount, .Note = CleanJournalNote(oneLine)})
+            lines.Add(New SilaJournalEntryLineDraft With {.Side = "debit", .AccountText = CleanAccountText(debitText), .Amount = amount, .Note = CleanJournalNote(oneLine)})
+            lines.Add(New SilaJournalEntryLineDraft With {.Side = "credit", .AccountText = CleanAccountText(creditText), .Amount = amount, .Note = CleanJournalNote(oneLine)})
         End If
 
         Return lines
@@ -603,7 +603,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' A row is credit when it contains a credit word, even if it also contains the debit word;
     ''' a row with neither is ignored. The amount is the last number in the row.
     ''' </summary>
-    Private Shared Function ParseExplicitSideLine(rawLine As String) As VelratoJournalEntryLineDraft
+    Private Shared Function ParseExplicitSideLine(rawLine As String) As SilaJournalEntryLineDraft
         Dim line = If(rawLine, "").Trim()
         If line = "" Then Return Nothing
         Dim normalized = VelratoCanonicalTerms.NormalizeArabic(line)
@@ -616,7 +616,7 @@ Public NotInheritable Class VelratoJournalEntryService
         Dim accountText = RemoveAmountText(line, amount)
         accountText = Regex.Replace(accountText, "(?i)\b(قيد|مدين|دائن|داين)\b", " ").Trim()
 
-        Return New VelratoJournalEntryLineDraft With {.Side = side, .AccountText = CleanAccountText(accountText), .Amount = amount, .Note = CleanJournalNote(line)}
+        Return New SilaJournalEntryLineDraft With {.Side = side, .AccountText = CleanAccountText(accountText), .Amount = amount, .Note = CleanJournalNote(line)}
     End Function
 
     ''' <summary>
@@ -625,8 +625,8 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' copies the debit amount. Example: a debit part with 500 and a credit part with no number
     ''' give 500 on both lines.
     ''' </summary>
-    Private Shared Function ParseDebitCreditSentence(text As String) As List(Of VelratoJournalEntryLineDraft)
-        Dim result As New List(Of VelratoJournalEntryLineDraft)
+    Private Shared Function ParseDebitCreditSentence(text As String) As List(Of SilaJournalEntryLineDraft)
+        Dim result As New List(Of SilaJournalEntryLineDraft)
         Dim match = Regex.Match(text, "مدين\s+(.+?)\s+دائ?ن\s+(.+)$", RegexOptions.IgnoreCase)
         If Not match.Success Then Return result
 
@@ -637,8 +637,8 @@ Public NotInheritable Class VelratoJournalEntryService
         If amount <= 0D Then amount = ExtractAmount(text)
         If creditAmount <= 0D Then creditAmount = amount
 
-        result.Add(New VelratoJournalEntryLineDraft With {.Side = "debit", .AccountText = CleanAccountText(RemoveAmountText(debitRaw, amount)), .Amount = amount, .Note = CleanJournalNote(text)})
-        result.Add(New VelratoJournalEntryLineDraft With {.Side = "credit", .AccountText = CleanAccountText(RemoveAmountText(creditRaw, creditAmount)), .Amount = creditAmount, .Note = CleanJournalNote(text)})
+        result.Add(New SilaJournalEntryLineDraft With {.Side = "debit", .AccountText = CleanAccountText(RemoveAmountText(debitRaw, amount)), .Amount = amount, .Note = CleanJournalNote(text)})
+        result.Add(New SilaJournalEntryLineDraft With {.Side = "credit", .AccountText = CleanAccountText(RemoveAmountText(creditRaw, creditAmount)), .Amount = creditAmount, .Note = CleanJournalNote(text)})
         Return result
     End Function
 
@@ -696,7 +696,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' equals the text exactly by name or code. Lines flagged PreferCreateAccount are never
     ''' assigned automatically. optionsSink, when given, receives the candidates.
     ''' </summary>
-    Private Shared Function ResolveLineAccount(draft As VelratoJournalEntryDraft, lineIndex As Integer, chatId As Long, logContext As VelratoAiLogContext, optionsSink As List(Of VelratoSuggestionOption)) As Boolean
+    Private Shared Function ResolveLineAccount(draft As SilaJournalEntryDraft, lineIndex As Integer, chatId As Long, logContext As SilaAiLogContext, optionsSink As List(Of VelratoSuggestionOption)) As Boolean
         If draft Is Nothing OrElse draft.Lines Is Nothing OrElse lineIndex < 0 OrElse lineIndex >= draft.Lines.Count Then Return False
         Dim line = draft.Lines(lineIndex)
         If line Is Nothing Then Return False
@@ -720,8 +720,8 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' ancestor name or group hint, best match first. Non-leaf rows are dropped after the TOP
     ''' 20, so fewer than 20 may come back.
     ''' </summary>
-    Private Shared Function FindAccounts(term As String, logContext As VelratoAiLogContext, Optional groupHint As String = "") As List(Of VelratoJournalAccountInfo)
-        Dim result As New List(Of VelratoJournalAccountInfo)
+    Private Shared Function FindAccounts(term As String, logContext As SilaAiLogContext, Optional groupHint As String = "") As List(Of SilaJournalAccountInfo)
+        Dim result As New List(Of SilaJournalAccountInfo)
         Dim text = CleanAccountText(term)
         If text = "" Then Return result
 
@@ -770,7 +770,7 @@ Public NotInheritable Class VelratoJournalEntryService
 
                 Using dr = cmd.ExecuteReader()
                     While dr.Read()
-                        Dim account As New VelratoJournalAccountInfo With {
+                        Dim account As New SilaJournalAccountInfo With {
                             .TreeId = SafeReaderInt(dr, "TreeID"),
                             .TreeNum = SafeReaderString(dr, "TreeNum"),
                             .TreeName = VelratoTreeResolver.OneLine(SafeReaderString(dr, "TreeName")),
@@ -790,7 +790,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Loads one non-deleted account by id with the same leaf rule as FindAccounts. Returns
     ''' Nothing for an id of 0 or less, a missing connection string or no row.
     ''' </summary>
-    Private Shared Function LoadAccountById(treeId As Integer, logContext As VelratoAiLogContext) As VelratoJournalAccountInfo
+    Private Shared Function LoadAccountById(treeId As Integer, logContext As SilaAiLogContext) As SilaJournalAccountInfo
         If treeId <= 0 Then Return Nothing
         Dim connectionString = VelratoSqlExecutor.GetConnectionString()
         If String.IsNullOrWhiteSpace(connectionString) Then Return Nothing
@@ -810,7 +810,7 @@ Public NotInheritable Class VelratoJournalEntryService
                 cmd.Parameters.Add(New SqlParameter("@tree_id", SqlDbType.Int) With {.Value = treeId})
                 Using dr = cmd.ExecuteReader()
                     If Not dr.Read() Then Return Nothing
-                    Return New VelratoJournalAccountInfo With {
+                    Return New SilaJournalAccountInfo With {
                         .TreeId = SafeReaderInt(dr, "TreeID"),
                         .TreeNum = SafeReaderString(dr, "TreeNum"),
                         .TreeName = VelratoTreeResolver.OneLine(SafeReaderString(dr, "TreeName")),
@@ -828,7 +828,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Nothing, so the user chooses. With no name match, the sheet using TblQaidMalyNo is taken
     ''' when exactly one does.
     ''' </summary>
-    Private Shared Function PickDefaultJournalSheet(sheets As List(Of VelratoJournalSheetInfo), text As String) As VelratoJournalSheetInfo
+    Private Shared Function PickDefaultJournalSheet(sheets As List(Of SilaJournalSheetInfo), text As String) As SilaJournalSheetInfo
         If sheets Is Nothing OrElse sheets.Count = 0 Then Return Nothing
         Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(text, ""))
         Dim matches = sheets.FindAll(Function(s) s.SheetName <> "" AndAlso normalized.Contains(VelratoCanonicalTerms.NormalizeArabic(s.SheetName)) AndAlso VelratoCanonicalTerms.NormalizeArabic(s.SheetName) <> VelratoCanonicalTerms.NormalizeArabic("قيد مالي"))
@@ -843,8 +843,8 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' permissions. Rows are checked for the type again after filtering, and rows without a
     ''' positive SheetID are skipped.
     ''' </summary>
-    Private Shared Function LoadJournalSheets(logContext As VelratoAiLogContext) As List(Of VelratoJournalSheetInfo)
-        Dim result As New List(Of VelratoJournalSheetInfo)
+    Private Shared Function LoadJournalSheets(logContext As SilaAiLogContext) As List(Of SilaJournalSheetInfo)
+        Dim result As New List(Of SilaJournalSheetInfo)
         Dim connectionString = VelratoSqlExecutor.GetConnectionString()
         If String.IsNullOrWhiteSpace(connectionString) Then Return result
 
@@ -871,7 +871,7 @@ Public NotInheritable Class VelratoJournalEntryService
         For Each row As DataRow In table.Rows
             Dim currentDocumentType = SafeRowInt(row, "DocumentType")
             If currentDocumentType <> documentType Then Continue For
-            Dim info As New VelratoJournalSheetInfo With {
+            Dim info As New SilaJournalSheetInfo With {
                 .SheetId = SafeRowInt(row, "SheetID"),
                 .SheetName = SafeRowString(row, "SheetName"),
                 .TblNoName = SafeRowString(row, "TblNoName"),
@@ -887,7 +887,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Goes through the permission-filtered list, so a sheet the user cannot see returns
     ''' Nothing.
     ''' </summary>
-    Private Shared Function LoadJournalSheetById(sheetId As Integer, logContext As VelratoAiLogContext) As VelratoJournalSheetInfo
+    Private Shared Function LoadJournalSheetById(sheetId As Integer, logContext As SilaAiLogContext) As SilaJournalSheetInfo
         Dim sheets = LoadJournalSheets(logContext)
         For Each sheet In sheets
             If sheet IsNot Nothing AndAlso sheet.SheetId = sheetId Then Return sheet
@@ -899,12 +899,12 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Writes the numbering row, the header and every line in one transaction. Any failure
     ''' rolls back all three and rethrows.
     ''' </summary>
-    Private Shared Function SaveDraft(draft As VelratoJournalEntryDraft, postNow As Boolean, logContext As VelratoAiLogContext) As VelratoJournalEntrySaveResult
+    Private Shared Function SaveDraft(draft As SilaJournalEntryDraft, postNow As Boolean, logContext As SilaAiLogContext) As SilaJournalEntrySaveResult
         Dim connectionString = VelratoSqlExecutor.GetConnectionString()
         If String.IsNullOrWhiteSpace(connectionString) Then Throw New Exception("تعذر قراءة اتصال قاعدة البيانات.")
 
         ' DocumentType on the result carries the sheet id, which the PDF export uses later.
-        Dim result As New VelratoJournalEntrySaveResult With {.DocumentType = draft.SheetId, .Posted = postNow}
+        Dim result As New SilaJournalEntrySaveResult With {.DocumentType = draft.SheetId, .Posted = postNow}
         Dim userId = SafeCurrentUserId()
         VelratoUserHistoryService.LogUserContextAppliedToSave("journal_entry", userId, logContext)
         Dim nowTime = DateTime.Now
@@ -1004,7 +1004,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Runs after commit and outside the transaction. A failure here leaves the saved entry in
     ''' place and only adds a note to the reply.
     ''' </summary>
-    Private Shared Function UpdateAccountBalancesAfterCommit(saveResult As VelratoJournalEntrySaveResult, logContext As VelratoAiLogContext, ByRef failureMessage As String) As Boolean
+    Private Shared Function UpdateAccountBalancesAfterCommit(saveResult As SilaJournalEntrySaveResult, logContext As SilaAiLogContext, ByRef failureMessage As String) As Boolean
         failureMessage = ""
         If saveResult Is Nothing OrElse saveResult.QaidID <= 0 Then Return False
         Try
@@ -1020,7 +1020,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Returns the export result only when the file exists and is not empty. Otherwise it
     ''' returns Nothing with a reason in failureMessage; it never throws.
     ''' </summary>
-    Private Shared Function GenerateJournalPdfAfterSave(saveResult As VelratoJournalEntrySaveResult, logContext As VelratoAiLogContext, ByRef failureMessage As String) As VelratoPdfExportResult
+    Private Shared Function GenerateJournalPdfAfterSave(saveResult As SilaJournalEntrySaveResult, logContext As SilaAiLogContext, ByRef failureMessage As String) As SilaPdfExportResult
         failureMessage = ""
         If saveResult Is Nothing OrElse saveResult.QaidID <= 0 OrElse saveResult.DocumentType <= 0 Then
             failureMessage = "بيانات القيد المحفوظ غير مكتملة لتوليد PDF."
@@ -1050,7 +1050,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' with a TblQaid* numbering table, at least two lines, an account and a positive amount on
     ''' every line, every account still a leaf, and balanced totals. Null lines are skipped.
     ''' </summary>
-    Private Shared Function ValidateDraft(draft As VelratoJournalEntryDraft, ByRef message As String, logContext As VelratoAiLogContext) As Boolean
+    Private Shared Function ValidateDraft(draft As SilaJournalEntryDraft, ByRef message As String, logContext As SilaAiLogContext) As Boolean
         message = ""
         If draft Is Nothing Then
             message = "مسودة القيد غير صالحة."
@@ -1094,7 +1094,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' must be positive. A line whose side is neither value counts toward neither total.
     ''' Example: debit 100.0004 against credit 100 rounds to 100.000 on both sides and passes.
     ''' </summary>
-    Private Shared Function IsBalanced(draft As VelratoJournalEntryDraft, ByRef message As String, logContext As VelratoAiLogContext) As Boolean
+    Private Shared Function IsBalanced(draft As SilaJournalEntryDraft, ByRef message As String, logContext As SilaAiLogContext) As Boolean
         Dim debit = 0D
         Dim credit = 0D
         If draft IsNot Nothing AndAlso draft.Lines IsNot Nothing Then
@@ -1122,7 +1122,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' <summary>
     ''' Any side other than debit is shown and totalled as credit.
     ''' </summary>
-    Private Shared Function BuildConfirmationMessage(draft As VelratoJournalEntryDraft) As String
+    Private Shared Function BuildConfirmationMessage(draft As SilaJournalEntryDraft) As String
         Dim debitTotal = 0D
         Dim creditTotal = 0D
 
@@ -1154,12 +1154,12 @@ Public NotInheritable Class VelratoJournalEntryService
         Return text.ToString().Trim()
     End Function
 
-    Private Shared Function BuildAccountDisplayName(account As VelratoJournalAccountInfo) As String
+    Private Shared Function BuildAccountDisplayName(account As SilaJournalAccountInfo) As String
         If account Is Nothing Then Return ""
         Return BuildAccountDisplayName(account.TreeParentName, account.TreeNum, account.TreeName)
     End Function
 
-    Private Shared Function BuildAccountDisplayName(line As VelratoJournalEntryLineDraft) As String
+    Private Shared Function BuildAccountDisplayName(line As SilaJournalEntryLineDraft) As String
         If line Is Nothing Then Return ""
         Return BuildAccountDisplayName(line.AccountParentName, line.AccountCode, line.AccountName)
     End Function
@@ -1191,28 +1191,28 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' list rather than a fallback search. With no placement, the suggested-parent search is
     ''' used.
     ''' </summary>
-    Private Shared Function PromptJournalAccountParent(chatId As Long, draft As VelratoJournalEntryDraft, logContext As VelratoAiLogContext, Optional forceManualChoice As Boolean = False) As VelratoProcessResult
+    Private Shared Function PromptJournalAccountParent(chatId As Long, draft As SilaJournalEntryDraft, logContext As SilaAiLogContext, Optional forceManualChoice As Boolean = False) As SilaProcessResult
         If Not VelratoAccountEntryService.CanCreateAccounts(logContext) Then
-            Return VelratoProcessResult.CreateFailure("لا تملك صلاحية إنشاء حساب جديد في دليل الحسابات.", "")
+            Return SilaProcessResult.CreateFailure("لا تملك صلاحية إنشاء حساب جديد في دليل الحسابات.", "")
         End If
 
         Dim lineIndex = draft.PendingLineIndex
         If lineIndex < 0 OrElse draft.Lines Is Nothing OrElse lineIndex >= draft.Lines.Count Then
             lineIndex = FindFirstUnresolvedAccountLine(draft)
         End If
-        If lineIndex < 0 Then Return VelratoProcessResult.CreateFailure("لا يوجد حساب ناقص في مسودة القيد.", "")
+        If lineIndex < 0 Then Return SilaProcessResult.CreateFailure("لا يوجد حساب ناقص في مسودة القيد.", "")
 
         draft.PendingLineIndex = lineIndex
         draft.PendingCreateLineIndex = lineIndex
         draft.PendingCreateAccountName = CleanAccountText(draft.Lines(lineIndex).AccountText)
-        If draft.PendingCreateAccountName = "" Then Return VelratoProcessResult.CreateFailure("اسم الحساب الجديد غير واضح.", "")
+        If draft.PendingCreateAccountName = "" Then Return SilaProcessResult.CreateFailure("اسم الحساب الجديد غير واضح.", "")
 
         Dim placement = VelratoChartAccountPlacementService.Resolve(draft.PendingCreateAccountName, draft.Lines(lineIndex).AccountGroupHint, logContext)
-        Dim parents As List(Of VelratoAccountParentInfo) = Nothing
+        Dim parents As List(Of SilaAccountParentInfo) = Nothing
         If placement IsNot Nothing AndAlso placement.Candidates IsNot Nothing AndAlso placement.Candidates.Count > 0 Then
             parents = placement.Candidates
         ElseIf placement IsNot Nothing AndAlso placement.IsHandled Then
-            parents = New List(Of VelratoAccountParentInfo)
+            parents = New List(Of SilaAccountParentInfo)
         Else
             parents = VelratoAccountEntryService.FindSuggestedParentsForAccount(draft.PendingCreateAccountName, draft.Lines(lineIndex).AccountGroupHint, logContext)
         End If
@@ -1294,12 +1294,12 @@ Public NotInheritable Class VelratoJournalEntryService
         Dim parentOptions = BuildParentAccountOptions(LimitParentOptions(parents, If(forceManualChoice, 8, 3)), lineIndex)
         ' With no candidates at all, the flow ends with a message instead of an empty picker.
         If parentOptions.Count = 0 Then
-            Return VelratoProcessResult.CreateFailure("لم أجد حسابات أب مناسبة لإنشاء الحساب الجديد. افتح الحساب من دليل الحسابات أو اكتب حساباً موجوداً.", "")
+            Return SilaProcessResult.CreateFailure("لم أجد حسابات أب مناسبة لإنشاء الحساب الجديد. افتح الحساب من دليل الحسابات أو اكتب حساباً موجوداً.", "")
         End If
 
         Dim session = SaveDraftSession(chatId, draft, PendingParentAccount, parentOptions)
         Dim markup = VelratoTelegramInlinePicker.BuildPicker(session.SessionId, PendingParentAccount, parentOptions, logContext)
-        Return VelratoProcessResult.CreateNeedUserPick("لم أستطع تحديد مكان إنشاء الحساب بثقة كافية." & vbCrLf &
+        Return SilaProcessResult.CreateNeedUserPick("لم أستطع تحديد مكان إنشاء الحساب بثقة كافية." & vbCrLf &
                                                    "اختر أقرب مكان لإنشاء الحساب الجديد: «" & draft.PendingCreateAccountName & "»", markup, session)
     End Function
 
@@ -1308,13 +1308,13 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' create-confirm stage. The group, path and class fields are reset first, so a manual
     ''' parent pick drops an earlier placement's intermediate group.
     ''' </summary>
-    Private Shared Function PromptJournalAccountCreateConfirmation(chatId As Long, draft As VelratoJournalEntryDraft, parent As VelratoAccountParentInfo, logContext As VelratoAiLogContext, Optional autoSelected As Boolean = False, Optional confidenceScore As Decimal = 0D, Optional placement As VelratoAccountPlacementResult = Nothing) As VelratoProcessResult
+    Private Shared Function PromptJournalAccountCreateConfirmation(chatId As Long, draft As SilaJournalEntryDraft, parent As SilaAccountParentInfo, logContext As SilaAiLogContext, Optional autoSelected As Boolean = False, Optional confidenceScore As Decimal = 0D, Optional placement As SilaAccountPlacementResult = Nothing) As SilaProcessResult
         If draft Is Nothing OrElse parent Is Nothing Then
-            Return VelratoProcessResult.CreateFailure("تعذر تجهيز تأكيد إنشاء الحساب.", "")
+            Return SilaProcessResult.CreateFailure("تعذر تجهيز تأكيد إنشاء الحساب.", "")
         End If
 
         Dim accountName = CleanAccountText(draft.PendingCreateAccountName)
-        If accountName = "" Then Return VelratoProcessResult.CreateFailure("اسم الحساب الجديد غير واضح.", "")
+        If accountName = "" Then Return SilaProcessResult.CreateFailure("اسم الحساب الجديد غير واضح.", "")
 
         draft.PendingCreateParentTreeId = parent.TreeId
         draft.PendingCreateIntermediateGroupName = ""
@@ -1365,7 +1365,7 @@ Public NotInheritable Class VelratoJournalEntryService
             }
         )
 
-        Return VelratoProcessResult.CreateNeedUserPick(sb.ToString(), New InlineKeyboardMarkup(buttons), session)
+        Return SilaProcessResult.CreateNeedUserPick(sb.ToString(), New InlineKeyboardMarkup(buttons), session)
     End Function
 
     ''' <summary>
@@ -1373,25 +1373,25 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' created first under the parent and becomes the parent of the new account. The new
     ''' account and any group allow both debit and credit and take the parent's TreeType.
     ''' </summary>
-    Private Shared Function CreatePendingJournalAccount(chatId As Long, draft As VelratoJournalEntryDraft, logContext As VelratoAiLogContext) As VelratoProcessResult
+    Private Shared Function CreatePendingJournalAccount(chatId As Long, draft As SilaJournalEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
         If Not VelratoAccountEntryService.CanCreateAccounts(logContext) Then
-            Return VelratoProcessResult.CreateFailure("لا تملك صلاحية إنشاء حساب جديد في دليل الحسابات.", "")
+            Return SilaProcessResult.CreateFailure("لا تملك صلاحية إنشاء حساب جديد في دليل الحسابات.", "")
         End If
 
         Dim lineIndex = draft.PendingCreateLineIndex
         If lineIndex < 0 OrElse draft.Lines Is Nothing OrElse lineIndex >= draft.Lines.Count Then
-            Return VelratoProcessResult.CreateFailure("تعذر تحديد سطر الحساب المطلوب إنشاؤه.", "")
+            Return SilaProcessResult.CreateFailure("تعذر تحديد سطر الحساب المطلوب إنشاؤه.", "")
         End If
 
         Dim accountName = CleanAccountText(draft.PendingCreateAccountName)
         If accountName = "" Then accountName = CleanAccountText(draft.Lines(lineIndex).AccountText)
-        If accountName = "" Then Return VelratoProcessResult.CreateFailure("اسم الحساب الجديد غير واضح.", "")
-        If draft.PendingCreateParentTreeId <= 0 Then Return VelratoProcessResult.CreateFailure("يجب اختيار الحساب الأب قبل إنشاء الحساب.", "")
+        If accountName = "" Then Return SilaProcessResult.CreateFailure("اسم الحساب الجديد غير واضح.", "")
+        If draft.PendingCreateParentTreeId <= 0 Then Return SilaProcessResult.CreateFailure("يجب اختيار الحساب الأب قبل إنشاء الحساب.", "")
 
         Try
             Dim parent = VelratoAccountEntryService.LoadParent(draft.PendingCreateParentTreeId, logContext)
             If parent Is Nothing OrElse parent.TreeId <= 0 Then
-                Return VelratoProcessResult.CreateFailure("الحساب الأب المختار غير متاح.", "")
+                Return SilaProcessResult.CreateFailure("الحساب الأب المختار غير متاح.", "")
             End If
 
             Dim intermediateGroupName = CleanAccountText(draft.PendingCreateIntermediateGroupName)
@@ -1422,11 +1422,11 @@ Public NotInheritable Class VelratoJournalEntryService
                 )
                 Dim createdParentGroup = VelratoAccountEntryService.SaveAccount(groupDraft, logContext)
                 If createdParentGroup Is Nothing OrElse createdParentGroup.TreeId <= 0 Then
-                    Return VelratoProcessResult.CreateFailure("تعذر إنشاء المجموعة الوسيطة في دليل الحسابات.", "")
+                    Return SilaProcessResult.CreateFailure("تعذر إنشاء المجموعة الوسيطة في دليل الحسابات.", "")
                 End If
                 parent = VelratoAccountEntryService.LoadParent(createdParentGroup.TreeId, logContext)
                 If parent Is Nothing OrElse parent.TreeId <= 0 Then
-                    Return VelratoProcessResult.CreateFailure("تم إنشاء المجموعة الوسيطة لكن تعذر تحميلها.", "")
+                    Return SilaProcessResult.CreateFailure("تم إنشاء المجموعة الوسيطة لكن تعذر تحميلها.", "")
                 End If
             End If
 
@@ -1459,14 +1459,14 @@ Public NotInheritable Class VelratoJournalEntryService
             )
             Dim result = VelratoAccountEntryService.SaveAccount(accountDraft, logContext)
             If result Is Nothing OrElse result.TreeId <= 0 Then
-                Return VelratoProcessResult.CreateFailure("تعذر إنشاء الحساب الجديد.", "")
+                Return SilaProcessResult.CreateFailure("تعذر إنشاء الحساب الجديد.", "")
             End If
 
             ' If the new account cannot be read back, the save result is used and treated as a
             ' leaf.
             Dim account = LoadAccountById(result.TreeId, logContext)
             If account Is Nothing Then
-                account = New VelratoJournalAccountInfo With {
+                account = New SilaJournalAccountInfo With {
                     .TreeId = result.TreeId,
                     .TreeNum = result.TreeNum,
                     .TreeName = result.TreeName,
@@ -1515,7 +1515,7 @@ Public NotInheritable Class VelratoJournalEntryService
                     {"path", draft.PendingCreatePathPreview}
                 }
             )
-            Return VelratoProcessResult.CreateFailure("تعذر إنشاء الحساب الجديد في دليل الحسابات.", ex.Message)
+            Return SilaProcessResult.CreateFailure("تعذر إنشاء الحساب الجديد في دليل الحسابات.", ex.Message)
         End Try
     End Function
 
@@ -1526,7 +1526,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' picked automatically. The checks run in that order, so a vehicle word decides before an
     ''' asset word.
     ''' </summary>
-    Private Shared Function ShouldAutoSelectParent(parent As VelratoAccountParentInfo, accountName As String, groupHint As String) As Boolean
+    Private Shared Function ShouldAutoSelectParent(parent As SilaAccountParentInfo, accountName As String, groupHint As String) As Boolean
         If parent Is Nothing OrElse parent.TreeId <= 0 OrElse parent.Score < 90D Then Return False
 
         Dim normalized = VelratoCanonicalTerms.NormalizeArabic(accountName & " " & groupHint & " " & parent.TreeName & " " & parent.ParentName).ToLowerInvariant()
@@ -1557,7 +1557,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' no customer, supplier or company word in the target path, and a parent without movement.
     ''' Other classes need confidence 100 and a parent without movement.
     ''' </summary>
-    Private Shared Function ShouldAutoSelectPlacement(placement As VelratoAccountPlacementResult) As Boolean
+    Private Shared Function ShouldAutoSelectPlacement(placement As SilaAccountPlacementResult) As Boolean
         If placement Is Nothing OrElse placement.TargetParent Is Nothing OrElse placement.TargetParent.TreeId <= 0 Then Return False
         If placement.Confidence < 90D Then Return False
 
@@ -1596,8 +1596,8 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Keeps at least one parent even for a maxCount of 0 or less. Null entries and ids of 0 or
     ''' less are skipped without counting.
     ''' </summary>
-    Private Shared Function LimitParentOptions(parents As List(Of VelratoAccountParentInfo), maxCount As Integer) As List(Of VelratoAccountParentInfo)
-        Dim result As New List(Of VelratoAccountParentInfo)
+    Private Shared Function LimitParentOptions(parents As List(Of SilaAccountParentInfo), maxCount As Integer) As List(Of SilaAccountParentInfo)
+        Dim result As New List(Of SilaAccountParentInfo)
         If parents Is Nothing Then Return result
 
         Dim safeTake = Math.Max(1, maxCount)
@@ -1610,7 +1610,7 @@ Public NotInheritable Class VelratoJournalEntryService
         Return result
     End Function
 
-    Private Shared Function BuildParentAccountOptions(parents As List(Of VelratoAccountParentInfo), lineIndex As Integer) As List(Of VelratoSuggestionOption)
+    Private Shared Function BuildParentAccountOptions(parents As List(Of SilaAccountParentInfo), lineIndex As Integer) As List(Of VelratoSuggestionOption)
         Dim result As New List(Of VelratoSuggestionOption)
         If parents Is Nothing Then Return result
 
@@ -1635,7 +1635,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Account buttons use the same four-part callback shape with the account id last. The
     ''' create and cancel rows carry the short actions.
     ''' </summary>
-    Private Shared Function BuildAccountPickerWithCreateButton(sessionId As String, options As List(Of VelratoSuggestionOption), logContext As VelratoAiLogContext) As InlineKeyboardMarkup
+    Private Shared Function BuildAccountPickerWithCreateButton(sessionId As String, options As List(Of VelratoSuggestionOption), logContext As SilaAiLogContext) As InlineKeyboardMarkup
         Dim rows As New List(Of InlineKeyboardButton())
         If options IsNot Nothing Then
             For Each option_ In options
@@ -1652,7 +1652,7 @@ Public NotInheritable Class VelratoJournalEntryService
         Return New InlineKeyboardMarkup(rows)
     End Function
 
-    Private Shared Function BuildSheetOptions(sheets As List(Of VelratoJournalSheetInfo)) As List(Of VelratoSuggestionOption)
+    Private Shared Function BuildSheetOptions(sheets As List(Of SilaJournalSheetInfo)) As List(Of VelratoSuggestionOption)
         Dim result As New List(Of VelratoSuggestionOption)
         If sheets Is Nothing Then Return result
         For Each sheet In sheets
@@ -1668,7 +1668,7 @@ Public NotInheritable Class VelratoJournalEntryService
         Return result
     End Function
 
-    Private Shared Function BuildAccountOptions(accounts As List(Of VelratoJournalAccountInfo), lineIndex As Integer, logContext As VelratoAiLogContext) As List(Of VelratoSuggestionOption)
+    Private Shared Function BuildAccountOptions(accounts As List(Of SilaJournalAccountInfo), lineIndex As Integer, logContext As SilaAiLogContext) As List(Of VelratoSuggestionOption)
         Dim result As New List(Of VelratoSuggestionOption)
         If accounts Is Nothing Then Return result
         For Each account In accounts
@@ -1691,9 +1691,9 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' SessionId, so every stage of one draft is saved under the same id, which is the first 12
     ''' hex characters of a new GUID. Each save sets an expiry 15 minutes later.
     ''' </summary>
-    Private Shared Function SaveDraftSession(chatId As Long, draft As VelratoJournalEntryDraft, pendingEntityType As String, options As List(Of VelratoSuggestionOption)) As VelratoPendingPlanSession
+    Private Shared Function SaveDraftSession(chatId As Long, draft As SilaJournalEntryDraft, pendingEntityType As String, options As List(Of VelratoSuggestionOption)) As SilaPendingPlanSession
         If draft.SessionId = "" Then draft.SessionId = Guid.NewGuid().ToString("N").Substring(0, 12)
-        Dim session As New VelratoPendingPlanSession With {
+        Dim session As New SilaPendingPlanSession With {
             .SessionId = draft.SessionId,
             .ChatId = chatId,
             .UserText = draft.OriginalText,
@@ -1712,9 +1712,9 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Malformed or empty JSON yields Nothing instead of an exception, and callers treat
     ''' Nothing as a lost draft.
     ''' </summary>
-    Private Shared Function DeserializeDraft(json As String) As VelratoJournalEntryDraft
+    Private Shared Function DeserializeDraft(json As String) As SilaJournalEntryDraft
         Try
-            Return JsonConvert.DeserializeObject(Of VelratoJournalEntryDraft)(If(json, ""))
+            Return JsonConvert.DeserializeObject(Of SilaJournalEntryDraft)(If(json, ""))
         Catch
             Return Nothing
         End Try
@@ -1824,7 +1824,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Words for receipts, invoices, reports, movements, statements or printing veto a journal
     ''' request, even when a journal word is present.
     ''' </summary>
-    Private Shared Function IsJournalCreateRequest(text As String, logContext As VelratoAiLogContext) As Boolean
+    Private Shared Function IsJournalCreateRequest(text As String, logContext As SilaAiLogContext) As Boolean
         Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(text, "")).ToLowerInvariant()
         If ContainsOtherDomainIntent(normalized) Then Return False
         If HasExplicitJournalIntent(normalized) Then Return True
@@ -1851,7 +1851,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' This is the reverse priority of IsJournalCreateRequest. Inside an open draft, a journal
     ''' word keeps the text in the draft even when a word from another domain is present.
     ''' </summary>
-    Private Shared Function ShouldRejectPendingJournalText(pendingEntityType As String, userText As String, logContext As VelratoAiLogContext) As Boolean
+    Private Shared Function ShouldRejectPendingJournalText(pendingEntityType As String, userText As String, logContext As SilaAiLogContext) As Boolean
         Dim normalized = VelratoCanonicalTerms.NormalizeArabic(If(userText, "")).ToLowerInvariant()
         If HasExplicitJournalIntent(normalized) Then Return False
         If ContainsOtherDomainIntent(normalized) Then Return True
@@ -1861,8 +1861,8 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' <summary>
     ''' Needs an authenticated session and at least one journal sheet visible to the user.
     ''' </summary>
-    Private Shared Function UserCanCreateJournal(logContext As VelratoAiLogContext) As Boolean
-        Dim session As VelratoTelegramAuthSession = Nothing
+    Private Shared Function UserCanCreateJournal(logContext As SilaAiLogContext) As Boolean
+        Dim session As SilaTelegramAuthSession = Nothing
         If Not VelratoPermissionService.TryGetCurrentSession(session, logContext) Then Return False
         Return LoadJournalSheets(logContext).Count > 0
     End Function
@@ -2006,7 +2006,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' including notes supplied through StartStructuredDraft. Falls back to the first 120
     ''' characters of the cleaned text, then to a fixed title.
     ''' </summary>
-    Public Shared Sub NormalizeJournalDraftNote(draft As VelratoJournalEntryDraft, originalText As String, logContext As VelratoAiLogContext)
+    Public Shared Sub NormalizeJournalDraftNote(draft As SilaJournalEntryDraft, originalText As String, logContext As SilaAiLogContext)
         If draft Is Nothing Then Exit Sub
 
         Dim generatedNote = BuildJournalEntrySummary(draft, originalText)
@@ -2030,7 +2030,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' listed there gets the cash-shortage title before the expense rule is reached. Results
     ''' are capped at 120 characters.
     ''' </summary>
-    Private Shared Function BuildJournalEntrySummary(draft As VelratoJournalEntryDraft, originalText As String) As String
+    Private Shared Function BuildJournalEntrySummary(draft As SilaJournalEntryDraft, originalText As String) As String
         Dim normalizedOriginal = VelratoCanonicalTerms.NormalizeArabic(If(originalText, "")).ToLowerInvariant()
         Dim debitLine = FirstLineBySide(draft, "debit")
         Dim creditLine = FirstLineBySide(draft, "credit")
@@ -2092,7 +2092,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Only lines with a positive amount count. Compound means more than two lines, or more
     ''' than one line on a side.
     ''' </summary>
-    Private Shared Function IsCompoundJournalDraft(draft As VelratoJournalEntryDraft) As Boolean
+    Private Shared Function IsCompoundJournalDraft(draft As SilaJournalEntryDraft) As Boolean
         If draft Is Nothing OrElse draft.Lines Is Nothing Then Return False
 
         Dim totalLines = 0
@@ -2111,7 +2111,7 @@ Public NotInheritable Class VelratoJournalEntryService
         Return totalLines > 2 OrElse debitLines > 1 OrElse creditLines > 1
     End Function
 
-    Private Shared Function IsBadDebtWriteOffDraft(draft As VelratoJournalEntryDraft, normalizedOriginal As String) As Boolean
+    Private Shared Function IsBadDebtWriteOffDraft(draft As SilaJournalEntryDraft, normalizedOriginal As String) As Boolean
         Dim original = If(normalizedOriginal, "")
         If ContainsAnyText(original, {"اعدام", "إعدام", "اشطب", "شطب"}) AndAlso ContainsAnyText(original, {"دين", "ديون", "ذمم", "مديون"}) Then Return True
         If draft Is Nothing OrElse draft.Lines Is Nothing Then Return False
@@ -2146,7 +2146,7 @@ Public NotInheritable Class VelratoJournalEntryService
         Return True
     End Function
 
-    Private Shared Function FirstLineBySide(draft As VelratoJournalEntryDraft, side As String) As VelratoJournalEntryLineDraft
+    Private Shared Function FirstLineBySide(draft As SilaJournalEntryDraft, side As String) As SilaJournalEntryLineDraft
         If draft Is Nothing OrElse draft.Lines Is Nothing Then Return Nothing
         For Each line In draft.Lines
             If line IsNot Nothing AndAlso String.Equals(line.Side, side, StringComparison.OrdinalIgnoreCase) Then Return line
@@ -2158,7 +2158,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Strips a leading numeric code such as "1101 - " and any trailing dash part that starts
     ''' with an owner, company, branch or center word.
     ''' </summary>
-    Private Shared Function SimplifyJournalAccountLabel(line As VelratoJournalEntryLineDraft) As String
+    Private Shared Function SimplifyJournalAccountLabel(line As SilaJournalEntryLineDraft) As String
         If line Is Nothing Then Return ""
         Dim raw = CleanJournalNote(If(Not String.IsNullOrWhiteSpace(line.AccountName), line.AccountName, line.AccountText))
         raw = Regex.Replace(raw, "^\s*\d+\s*[-/\\]?\s*", " ")
@@ -2202,7 +2202,7 @@ Public NotInheritable Class VelratoJournalEntryService
         Return Regex.Replace((If(value, "")).Trim(), "\s+", " ").Trim()
     End Function
 
-    Private Shared Sub ApplyAccount(line As VelratoJournalEntryLineDraft, account As VelratoJournalAccountInfo)
+    Private Shared Sub ApplyAccount(line As SilaJournalEntryLineDraft, account As SilaJournalAccountInfo)
         If line Is Nothing OrElse account Is Nothing Then Return
         line.AccountId = account.TreeId
         line.AccountCode = account.TreeNum
@@ -2214,7 +2214,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' <summary>
     ''' Checks only the first, highest-scored match for an exact normalized name or code.
     ''' </summary>
-    Private Shared Function IsStrongSingleAccountMatch(term As String, matches As List(Of VelratoJournalAccountInfo)) As Boolean
+    Private Shared Function IsStrongSingleAccountMatch(term As String, matches As List(Of SilaJournalAccountInfo)) As Boolean
         If matches Is Nothing OrElse matches.Count = 0 Then Return False
         Dim normalizedTerm = VelratoCanonicalTerms.NormalizeArabic(If(term, "")).Trim()
         If normalizedTerm = "" Then Return False
@@ -2226,7 +2226,7 @@ Public NotInheritable Class VelratoJournalEntryService
         Return False
     End Function
 
-    Private Shared Function FindFirstUnresolvedAccountLine(draft As VelratoJournalEntryDraft) As Integer
+    Private Shared Function FindFirstUnresolvedAccountLine(draft As SilaJournalEntryDraft) As Integer
         If draft Is Nothing OrElse draft.Lines Is Nothing Then Return -1
         For i = 0 To draft.Lines.Count - 1
             If draft.Lines(i) IsNot Nothing AndAlso draft.Lines(i).AccountId <= 0 Then Return i
@@ -2238,7 +2238,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Matches on id and entity type. Returns Nothing when the picked id was not among the
     ''' stored options.
     ''' </summary>
-    Private Shared Function FindOption(pending As VelratoPendingPlanSession, entityType As String, entityId As Integer) As VelratoSuggestionOption
+    Private Shared Function FindOption(pending As SilaPendingPlanSession, entityType As String, entityId As Integer) As VelratoSuggestionOption
         If pending Is Nothing OrElse pending.Options Is Nothing Then Return Nothing
         For Each option_ In pending.Options
             If option_ IsNot Nothing AndAlso option_.EntityId = entityId AndAlso String.Equals(option_.EntityType, entityType, StringComparison.OrdinalIgnoreCase) Then
@@ -2342,45 +2342,45 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' <summary>
     ''' إنشاء قيد مالي مباشرة من سطور محددة الحسابات بدلاً من تحليل نص حر.
     ''' </summary>
-    Public Shared Function StartStructuredDraft(chatId As Long, lines As IList(Of StructuredLine), note As String, logContext As VelratoAiLogContext) As VelratoProcessResult
+    Public Shared Function StartStructuredDraft(chatId As Long, lines As IList(Of StructuredLine), note As String, logContext As SilaAiLogContext) As SilaProcessResult
         ' Web path with the accounts already chosen by id. Each line must be debit or credit,
         ' with a positive amount, on an existing leaf account. Amounts are rounded to 3 places
         ' before summing.
         If Not UserCanCreateJournal(logContext) Then
-            Return VelratoProcessResult.CreateFailure("لا تملك صلاحية إنشاء القيود المالية.", "")
+            Return SilaProcessResult.CreateFailure("لا تملك صلاحية إنشاء القيود المالية.", "")
         End If
         If lines Is Nothing OrElse lines.Count < 2 Then
-            Return VelratoProcessResult.CreateFailure("القيد يحتاج سطرين على الأقل: مدين ودائن.", "")
+            Return SilaProcessResult.CreateFailure("القيد يحتاج سطرين على الأقل: مدين ودائن.", "")
         End If
 
         Dim debitSum As Decimal = 0D
         Dim creditSum As Decimal = 0D
-        Dim draft As New VelratoJournalEntryDraft With {
+        Dim draft As New SilaJournalEntryDraft With {
             .ChatId = chatId,
             .Note = If(note, "").Trim(),
             .OriginalText = "قيد " & If(note, "").Trim()
         }
-        draft.Lines = New List(Of VelratoJournalEntryLineDraft)()
+        draft.Lines = New List(Of SilaJournalEntryLineDraft)()
 
         For Each sl In lines
             If sl Is Nothing Then Continue For
             Dim side = If(sl.Side, "").Trim().ToLowerInvariant()
             If side <> "debit" AndAlso side <> "credit" Then
-                Return VelratoProcessResult.CreateFailure("كل سطر قيد يكون مدينًا أو دائنًا.", "")
+                Return SilaProcessResult.CreateFailure("كل سطر قيد يكون مدينًا أو دائنًا.", "")
             End If
-            If sl.Amount <= 0D Then Return VelratoProcessResult.CreateFailure("مبلغ كل سطر يجب أن يكون أكبر من صفر.", "")
+            If sl.Amount <= 0D Then Return SilaProcessResult.CreateFailure("مبلغ كل سطر يجب أن يكون أكبر من صفر.", "")
 
             Dim account = LoadAccountById(sl.AccountId, logContext)
             If account Is Nothing Then
-                Return VelratoProcessResult.CreateFailure("الحساب رقم " & sl.AccountId.ToString(CultureInfo.InvariantCulture) & " غير موجود أو غير متاح لك.", "")
+                Return SilaProcessResult.CreateFailure("الحساب رقم " & sl.AccountId.ToString(CultureInfo.InvariantCulture) & " غير موجود أو غير متاح لك.", "")
             End If
             If Not account.IsLeaf Then
-                Return VelratoProcessResult.CreateFailure("«" & account.TreeName & "» حساب رئيسي؛ القيد يكون على حساب تحليلي تحته.", "")
+                Return SilaProcessResult.CreateFailure("«" & account.TreeName & "» حساب رئيسي؛ القيد يكون على حساب تحليلي تحته.", "")
             End If
 
             Dim amount = Math.Round(sl.Amount, 3)
             If side = "debit" Then debitSum += amount Else creditSum += amount
-            draft.Lines.Add(New VelratoJournalEntryLineDraft With {
+            draft.Lines.Add(New SilaJournalEntryLineDraft With {
                 .Side = side,
                 .AccountId = account.TreeId,
                 .AccountCode = account.TreeNum,
@@ -2395,7 +2395,7 @@ Public NotInheritable Class VelratoJournalEntryService
         ' Requires exact equality after rounding, which is stricter than the 0.001 tolerance
         ' in IsBalanced.
         If debitSum <> creditSum Then
-            Return VelratoProcessResult.CreateFailure("القيد غير متوازن: المدين " & debitSum.ToString("#,##0.###", CultureInfo.InvariantCulture) & " والدائن " & creditSum.ToString("#,##0.###", CultureInfo.InvariantCulture) & ".", "")
+            Return SilaProcessResult.CreateFailure("القيد غير متوازن: المدين " & debitSum.ToString("#,##0.###", CultureInfo.InvariantCulture) & " والدائن " & creditSum.ToString("#,##0.###", CultureInfo.InvariantCulture) & ".", "")
         End If
 
         NormalizeJournalDraftNote(draft, draft.OriginalText, logContext)
@@ -2407,14 +2407,14 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' <summary>
     ''' يكتب قيدًا غير مرحّل من بطاقة Web داخل معاملة قائمة.
     ''' </summary>
-    Friend Shared Function SaveWebJournal(c As SqlConnection, tx As SqlTransaction, draft As VelratoJournalEntryDraft, userId As Integer) As VelratoJournalEntrySaveResult
+    Friend Shared Function SaveWebJournal(c As SqlConnection, tx As SqlTransaction, draft As SilaJournalEntryDraft, userId As Integer) As SilaJournalEntrySaveResult
         Return SaveWebJournal(c, tx, draft, userId, 0L)
     End Function
 
     ''' <summary>
     ''' يكتب قيدًا غير مرحّل من بطاقة Web داخل معاملة قائمة، مع رقم الوردية إن وُجد.
     ''' </summary>
-    Friend Shared Function SaveWebJournal(c As SqlConnection, tx As SqlTransaction, draft As VelratoJournalEntryDraft, userId As Integer, shift As Long) As VelratoJournalEntrySaveResult
+    Friend Shared Function SaveWebJournal(c As SqlConnection, tx As SqlTransaction, draft As SilaJournalEntryDraft, userId As Integer, shift As Long) As SilaJournalEntrySaveResult
         ' Both overloads need a connection and an open transaction from the caller. This
         ' method never commits, so the entry, its number and the lock all belong to the
         ' caller's transaction.
@@ -2425,7 +2425,7 @@ Public NotInheritable Class VelratoJournalEntryService
         If Not IsSafeJournalNoTable(table) Then Throw New InvalidOperationException("WEB_NUMBER_TABLE_INVALID")
         ' Web saves are always unposted. Posted is False here, and DocumentWait is 1 on the
         ' header and on every line.
-        Dim result As New VelratoJournalEntrySaveResult With {.DocumentType = draft.SheetId, .Posted = False}
+        Dim result As New SilaJournalEntrySaveResult With {.DocumentType = draft.SheetId, .Posted = False}
         Dim nowTime = DateTime.Now
         Dim cleanNote = CleanJournalNote(draft.Note)
 
@@ -2477,7 +2477,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' Rewrites an existing unposted web entry in place and keeps its QaidID, QaidMalyID and
     ''' document number.
     ''' </summary>
-    Friend Shared Function ReplaceWebJournal(c As SqlConnection, tx As SqlTransaction, qaidId As Integer, qaidMalyId As Integer, draft As VelratoJournalEntryDraft, userId As Integer) As VelratoJournalEntrySaveResult
+    Friend Shared Function ReplaceWebJournal(c As SqlConnection, tx As SqlTransaction, qaidId As Integer, qaidMalyId As Integer, draft As SilaJournalEntryDraft, userId As Integer) As SilaJournalEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
         VelratoStoreRepository.DemandWritable(c, tx)
         ' UPDLOCK with HOLDLOCK keeps the header row locked for this transaction. The filter
@@ -2503,7 +2503,7 @@ Public NotInheritable Class VelratoJournalEntryService
         ' together.
         VelratoStoreRepository.Exec(c, tx, "DELETE FROM dbo.TblQaid WHERE QaidID=@q", New Object() {"@q", qaidId})
         InsertWebJournalLines(c, tx, draft, qaidId, qaidMalyId, cleanNote)
-        Return New VelratoJournalEntrySaveResult With {.DocumentType = draft.SheetId, .QaidMalyID = qaidMalyId, .QaidID = qaidId, .Posted = False, .DocumentNo = Convert.ToString(dt.Rows(0)("DocumentNo"), CultureInfo.InvariantCulture)}
+        Return New SilaJournalEntrySaveResult With {.DocumentType = draft.SheetId, .QaidMalyID = qaidMalyId, .QaidID = qaidId, .Posted = False, .DocumentNo = Convert.ToString(dt.Rows(0)("DocumentNo"), CultureInfo.InvariantCulture)}
     End Function
 
     ''' <summary>
@@ -2512,7 +2512,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' line has none. Example: 100 at rate 3.75 gives 375.000; 12.3456 at rate 2 gives 12.346 ×
     ''' 2 = 24.692.
     ''' </summary>
-    Friend Shared Function WebJournalLineLocal(line As VelratoJournalEntryLineDraft, journalRate As Decimal) As Decimal
+    Friend Shared Function WebJournalLineLocal(line As SilaJournalEntryLineDraft, journalRate As Decimal) As Decimal
         If line.LocalAmount.HasValue Then Return Math.Round(line.LocalAmount.Value, 3)
         Return Math.Round(Math.Round(line.Amount, 3) * If(line.CurrencyRate.HasValue, line.CurrencyRate.Value, journalRate), 3)
     End Function
@@ -2522,7 +2522,7 @@ Public NotInheritable Class VelratoJournalEntryService
     ''' on the matching side (ma or da); the other side is zero. A line's own currency, rate and
     ''' work-order movement type override the draft-level values.
     ''' </summary>
-    Private Shared Sub InsertWebJournalLines(c As SqlConnection, tx As SqlTransaction, draft As VelratoJournalEntryDraft, qaidId As Integer, qaidMalyId As Integer, cleanNote As String)
+    Private Shared Sub InsertWebJournalLines(c As SqlConnection, tx As SqlTransaction, draft As SilaJournalEntryDraft, qaidId As Integer, qaidMalyId As Integer, cleanNote As String)
         For Each line In draft.Lines
             Dim isDebit = String.Equals(line.Side, "debit", StringComparison.OrdinalIgnoreCase)
             Dim currma = If(isDebit, Math.Round(line.Amount, 3), 0D)

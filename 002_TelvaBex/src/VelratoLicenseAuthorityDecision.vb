@@ -2,8 +2,8 @@
 ''' Plain data holder. ResultCode starts empty rather than Nothing.
 ''' </summary>
 Public NotInheritable Class VelratoLicenseAuthorityDecision
-    Public Property Kind As VelratoLicenseAuthorityKind
+    Public Property Kind As SilaLicenseAuthorityKind
     Public Property ResultCode As String = String.Empty
-    Public Property StopScope As VelratoLicenseStopScope
+    Public Property StopScope As SilaLicenseStopScope
     Public Property ConfirmedAtUtc As Date?
 End Class

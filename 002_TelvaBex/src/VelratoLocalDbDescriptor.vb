@@ -11,7 +11,7 @@ Friend NotInheritable Class VelratoLocalDbDescriptor
     ''' <summary>
     ''' Gecerli paket cikmazsa nedeni bildiren red kodu; ilk belirli red nedeni tasinir.
     ''' </summary>
-    Public Property RejectCode As VelratoLocalEngineInstallCode = VelratoLocalEngineInstallCode.NotPublished
+    Public Property RejectCode As SilaLocalEngineInstallCode = SilaLocalEngineInstallCode.NotPublished
 
     Public Property HadText As Boolean
 
@@ -26,7 +26,7 @@ Friend NotInheritable Class VelratoLocalDbDescriptor
         descriptor.HadText = True
         ' Once text exists, any failure defaults to DescriptorInvalid. Build may later replace it
         ' with a more specific code.
-        descriptor.RejectCode = VelratoLocalEngineInstallCode.DescriptorInvalid
+        descriptor.RejectCode = SilaLocalEngineInstallCode.DescriptorInvalid
 
         ' Bolum sirasiyla toplanir; yinelenen bolum adi ikinci bolumu olusturur.
         Dim sections As New List(Of KeyValuePair(Of String, Dictionary(Of String, String)))
@@ -79,35 +79,35 @@ Friend NotInheritable Class VelratoLocalDbDescriptor
 
         If Not values.TryGetValue("LocalDbVersion", value) OrElse
            Not Regex.IsMatch(value, "^\d{1,3}\.\d{1,3}$") Then
-            Return Reject(descriptor, VelratoLocalEngineInstallCode.DescriptorInvalid)
+            Return Reject(descriptor, SilaLocalEngineInstallCode.DescriptorInvalid)
         End If
         package.LocalDbVersion = value
         ' The pattern allows at most three digits per part, so this parse cannot overflow.
         Dim major = Integer.Parse(value.Split("."c)(0), CultureInfo.InvariantCulture)
-        If major < 13 Then Return Reject(descriptor, VelratoLocalEngineInstallCode.DescriptorInvalid)
+        If major < 13 Then Return Reject(descriptor, SilaLocalEngineInstallCode.DescriptorInvalid)
 
         If Not values.TryGetValue("Arch", value) OrElse (value <> "x64" AndAlso value <> "x86") Then
-            Return Reject(descriptor, VelratoLocalEngineInstallCode.DescriptorInvalid)
+            Return Reject(descriptor, SilaLocalEngineInstallCode.DescriptorInvalid)
         End If
         package.Arch = value
 
         Dim minVersion As Version = Nothing
         If Not values.TryGetValue("MinWindows", value) OrElse
            Not Version.TryParse(value, minVersion) Then
-            Return Reject(descriptor, VelratoLocalEngineInstallCode.DescriptorInvalid)
+            Return Reject(descriptor, SilaLocalEngineInstallCode.DescriptorInvalid)
         End If
         package.MinWindows = minVersion
         ' MaxWindows is optional. If it is missing or empty, MaxWindows stays Nothing.
         If values.TryGetValue("MaxWindows", value) AndAlso value <> "" Then
             Dim maxVersion As Version = Nothing
             If Not Version.TryParse(value, maxVersion) Then
-                Return Reject(descriptor, VelratoLocalEngineInstallCode.DescriptorInvalid)
+                Return Reject(descriptor, SilaLocalEngineInstallCode.DescriptorInvalid)
             End If
             package.MaxWindows = maxVersion
         End If
 
         If Not Regex.IsMatch(sha, "^[0-9a-f]{64}$") Then
-            Return Reject(descriptor, VelratoLocalEngineInstallCode.DescriptorInvalid)
+            Return Reject(descriptor, SilaLocalEngineInstallCode.DescriptorInvalid)
         End If
         package.Sha256 = sha
 
@@ -120,17 +120,17 @@ Friend NotInheritable Class VelratoLocalDbDescriptor
             ' A failed parse, including Long overflow, leaves size at 0 and so reports
             ' SizeMissing. Only a parsed value over the limit reports SizeExceeded.
             Return Reject(descriptor, If(size > 209715200L,
-                                         VelratoLocalEngineInstallCode.SizeExceeded,
-                                         VelratoLocalEngineInstallCode.SizeMissing))
+                                         SilaLocalEngineInstallCode.SizeExceeded,
+                                         SilaLocalEngineInstallCode.SizeMissing))
         End If
         package.SizeBytes = size
 
         ' The scheme is checked before the host, so a non-HTTPS link reports InsecureUrl rather
         ' than HostNotTrusted.
         If Not url.StartsWith("https://", StringComparison.OrdinalIgnoreCase) Then
-            Return Reject(descriptor, VelratoLocalEngineInstallCode.InsecureUrl)
+            Return Reject(descriptor, SilaLocalEngineInstallCode.InsecureUrl)
         End If
-        If Not LocalEngineRealDownloader.IsTrustedStartUrl(url) Then Return Reject(descriptor, VelratoLocalEngineInstallCode.HostNotTrusted)
+        If Not LocalEngineRealDownloader.IsTrustedStartUrl(url) Then Return Reject(descriptor, SilaLocalEngineInstallCode.HostNotTrusted)
         package.Url = url
         Return package
     End Function
@@ -139,9 +139,9 @@ Friend NotInheritable Class VelratoLocalDbDescriptor
     ''' Only NotPublished or DescriptorInvalid is replaced. The first specific reason, counted in
     ''' section order, is kept even if other sections yield packages.
     ''' </summary>
-    Private Shared Function Reject(descriptor As VelratoLocalDbDescriptor, code As VelratoLocalEngineInstallCode) As VelratoLocalDbPackage
-        If descriptor.RejectCode = VelratoLocalEngineInstallCode.NotPublished OrElse
-           descriptor.RejectCode = VelratoLocalEngineInstallCode.DescriptorInvalid Then
+    Private Shared Function Reject(descriptor As VelratoLocalDbDescriptor, code As SilaLocalEngineInstallCode) As VelratoLocalDbPackage
+        If descriptor.RejectCode = SilaLocalEngineInstallCode.NotPublished OrElse
+           descriptor.RejectCode = SilaLocalEngineInstallCode.DescriptorInvalid Then
             descriptor.RejectCode = code
         End If
         Return Nothing

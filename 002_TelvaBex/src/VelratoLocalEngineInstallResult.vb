@@ -6,7 +6,7 @@ Public NotInheritable Class VelratoLocalEngineInstallResult
     ''' <summary>
     ''' Until set, a result reports Failed with Ok False.
     ''' </summary>
-    Public Property Code As VelratoLocalEngineInstallCode = VelratoLocalEngineInstallCode.Failed
+    Public Property Code As SilaLocalEngineInstallCode = SilaLocalEngineInstallCode.Failed
     Public Property Message As String = ""
     Public Property Detail As String = ""
     Public Property ExitCode As Integer

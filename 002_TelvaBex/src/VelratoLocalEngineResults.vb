@@ -37,8 +37,8 @@ Public NotInheritable Class VelratoLocalEngineResolution
     ''' A fresh resolution reads as code Ok with kind NeedsInstall until the resolver overwrites
     ''' both.
     ''' </summary>
-    Public Property Code As VelratoLocalEngineCode = VelratoLocalEngineCode.Ok
-    Public Property Kind As VelratoLocalEngineKind = VelratoLocalEngineKind.NeedsInstall
+    Public Property Code As SilaLocalEngineCode = SilaLocalEngineCode.Ok
+    Public Property Kind As SilaLocalEngineKind = SilaLocalEngineKind.NeedsInstall
     ''' <summary>
     ''' Has no initializer, so it stays Nothing unless set and readers must check it before use.
     ''' </summary>
@@ -66,7 +66,7 @@ Public Class VelratoLocalEngineResult
     ''' nor a coded failure.
     ''' </summary>
     Public Property Ok As Boolean
-    Public Property Code As VelratoLocalEngineCode = VelratoLocalEngineCode.Ok
+    Public Property Code As SilaLocalEngineCode = SilaLocalEngineCode.Ok
     Public Property Message As String = ""
     Public Property Detail As String = ""
 End Class

@@ -83,18 +83,18 @@ Friend NotInheritable Class VelratoLocalEngineText
     ''' exitCode appears only in the ToolFailed text. It is formatted with the invariant culture
     ''' so the number reads the same under any user locale.
     ''' </summary>
-    Public Shared Function ForCode(code As VelratoLocalEngineCode, Optional exitCode As Integer = 0) As String
+    Public Shared Function ForCode(code As SilaLocalEngineCode, Optional exitCode As Integer = 0) As String
         Select Case code
-            Case VelratoLocalEngineCode.Ok : Return "مكوّن قاعدة البيانات المحلية جاهز."
-            Case VelratoLocalEngineCode.Cancelled : Return "أُلغيت العملية؛ لم يتغير شيء."
-            Case VelratoLocalEngineCode.NotInstalled : Return "مكوّن قاعدة البيانات المحلية غير مثبت على هذا الجهاز."
-            Case VelratoLocalEngineCode.ToolMissing : Return "تثبيت مكوّن قاعدة البيانات المحلية ناقص. أعد تثبيته من «تفعيل المرجع»."
-            Case VelratoLocalEngineCode.ToolFailed : Return "تعذر على مكوّن قاعدة البيانات المحلية تنفيذ الأمر (الرمز " & exitCode.ToString(Globalization.CultureInfo.InvariantCulture) & "). أعد المحاولة بعد دقيقة."
-            Case VelratoLocalEngineCode.ToolTimeout : Return "تأخر مكوّن قاعدة البيانات المحلية فأُوقف الأمر. أعد المحاولة بعد دقيقة."
-            Case VelratoLocalEngineCode.ConnectFailed : Return "تعذر الاتصال بـمكوّن قاعدة البيانات المحلية. أعد المحاولة بعد دقيقة."
-            Case VelratoLocalEngineCode.VerifyFailed : Return "لم ينجح فحص مكوّن قاعدة البيانات المحلية، فلم يُستعمل. تواصل مع دعم alronor."
-            Case VelratoLocalEngineCode.NotStarted : Return "لم يبدأ مكوّن قاعدة البيانات المحلية. أعد المحاولة بعد دقيقة أو أعد تشغيل الجهاز."
-            Case VelratoLocalEngineCode.RefusedName : Return "رُفض الطلب: يُحذف مرجع alronor وحده، ولم يُمس غيره."
+            Case SilaLocalEngineCode.Ok : Return "مكوّن قاعدة البيانات المحلية جاهز."
+            Case SilaLocalEngineCode.Cancelled : Return "أُلغيت العملية؛ لم يتغير شيء."
+            Case SilaLocalEngineCode.NotInstalled : Return "مكوّن قاعدة البيانات المحلية غير مثبت على هذا الجهاز."
+            Case SilaLocalEngineCode.ToolMissing : Return "تثبيت مكوّن قاعدة البيانات المحلية ناقص. أعد تثبيته من «تفعيل المرجع»."
+            Case SilaLocalEngineCode.ToolFailed : Return "تعذر على مكوّن قاعدة البيانات المحلية تنفيذ الأمر (الرمز " & exitCode.ToString(Globalization.CultureInfo.InvariantCulture) & "). أعد المحاولة بعد دقيقة."
+            Case SilaLocalEngineCode.ToolTimeout : Return "تأخر مكوّن قاعدة البيانات المحلية فأُوقف الأمر. أعد المحاولة بعد دقيقة."
+            Case SilaLocalEngineCode.ConnectFailed : Return "تعذر الاتصال بـمكوّن قاعدة البيانات المحلية. أعد المحاولة بعد دقيقة."
+            Case SilaLocalEngineCode.VerifyFailed : Return "لم ينجح فحص مكوّن قاعدة البيانات المحلية، فلم يُستعمل. تواصل مع دعم alronor."
+            Case SilaLocalEngineCode.NotStarted : Return "لم يبدأ مكوّن قاعدة البيانات المحلية. أعد المحاولة بعد دقيقة أو أعد تشغيل الجهاز."
+            Case SilaLocalEngineCode.RefusedName : Return "رُفض الطلب: يُحذف مرجع alronor وحده، ولم يُمس غيره."
             ' Any code without a case, including values added to the enum later, shows this
             ' generic text, which also tells the user nothing changed.
             Case Else : Return "حدث خطأ غير متوقع في مكوّن قاعدة البيانات المحلية؛ لم يتغير شيء."

@@ -10,22 +10,22 @@ Public NotInheritable Class VelratoMainShellModeResolver
     ''' The workspace is possible only when the product name matches the Velrato name. Any other
     ''' product, or a blank name, is always Classic.
     ''' </summary>
-    Public Shared Function Resolve() As VelratoMainShellMode
+    Public Shared Function Resolve() As SilaMainShellMode
         If String.IsNullOrWhiteSpace(CStr(TelvaBexModule.SystemTypeName)) OrElse
            String.IsNullOrWhiteSpace(CStr(TelvaBexModule.VelratoName)) OrElse
            Not String.Equals(CStr(TelvaBexModule.SystemTypeName), CStr(TelvaBexModule.VelratoName), StringComparison.OrdinalIgnoreCase) Then
-            Return VelratoMainShellMode.Classic
+            Return SilaMainShellMode.Classic
         End If
 
         Return ResolveChoice(ShellChoice(), AutomaticWorkspace())
     End Function
 
-    Public Shared Function ResolveChoice(choice As Long, automaticWorkspace As Boolean) As VelratoMainShellMode
-        If choice = ShellClassicForced Then Return VelratoMainShellMode.Classic
-        If choice = ShellWorkspaceForced Then Return VelratoMainShellMode.Workspace
+    Public Shared Function ResolveChoice(choice As Long, automaticWorkspace As Boolean) As SilaMainShellMode
+        If choice = ShellClassicForced Then Return SilaMainShellMode.Classic
+        If choice = ShellWorkspaceForced Then Return SilaMainShellMode.Workspace
         ' Casts 1 or 0 to the enum, so this depends on the enum's numeric values for Workspace
         ' and Classic.
-        Return CType(If(automaticWorkspace, 1, 0), VelratoMainShellMode)
+        Return CType(If(automaticWorkspace, 1, 0), SilaMainShellMode)
     End Function
 
     Public Shared Function AutomaticWorkspace() As Boolean
@@ -86,22 +86,22 @@ Public NotInheritable Class VelratoMainShellModeResolver
     ''' <summary>
     ''' Needs eligibility plus matching, non-blank names. Otherwise Classic.
     ''' </summary>
-    Public Shared Function ResolveForEligibility(productName As String, velratoProductName As String, eligible As Boolean) As VelratoMainShellMode
+    Public Shared Function ResolveForEligibility(productName As String, velratoProductName As String, eligible As Boolean) As SilaMainShellMode
         If eligible AndAlso Not String.IsNullOrWhiteSpace(productName) AndAlso
            Not String.IsNullOrWhiteSpace(velratoProductName) AndAlso
            String.Equals(productName, velratoProductName, StringComparison.OrdinalIgnoreCase) Then
-            Return VelratoMainShellMode.Workspace
+            Return SilaMainShellMode.Workspace
         End If
-        Return VelratoMainShellMode.Classic
+        Return SilaMainShellMode.Classic
     End Function
 
-    Public Shared Function ResolveForProduct(productName As String, velratoProductName As String, configuredWorkspace As Boolean?) As VelratoMainShellMode
+    Public Shared Function ResolveForProduct(productName As String, velratoProductName As String, configuredWorkspace As Boolean?) As SilaMainShellMode
         ' Unlike ResolveForEligibility, two Nothing names compare equal here and pass this
         ' check.
-        If Not String.Equals(productName, velratoProductName, StringComparison.OrdinalIgnoreCase) Then Return VelratoMainShellMode.Classic
+        If Not String.Equals(productName, velratoProductName, StringComparison.OrdinalIgnoreCase) Then Return SilaMainShellMode.Classic
         ' An explicit setting wins. With no setting, a matching product gets the workspace.
-        If configuredWorkspace.HasValue Then Return CType(If(configuredWorkspace.Value, 1, 0), VelratoMainShellMode)
-        Return VelratoMainShellMode.Workspace
+        If configuredWorkspace.HasValue Then Return CType(If(configuredWorkspace.Value, 1, 0), SilaMainShellMode)
+        Return SilaMainShellMode.Workspace
     End Function
 
     Private Shared Function ReadConfiguredWorkspaceSetting() As Boolean?
@@ -123,6 +123,6 @@ Public NotInheritable Class VelratoMainShellModeResolver
     End Function
 
     Public Shared Function IsWorkspaceEnabled() As Boolean
-        Return Resolve() = VelratoMainShellMode.Workspace
+        Return Resolve() = SilaMainShellMode.Workspace
     End Function
 End Class

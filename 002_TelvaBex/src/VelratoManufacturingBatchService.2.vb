@@ -77,7 +77,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
     End Sub
     Private Shared Sub RefreshDraftCosts(
         con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long,
-        mode As VelratoInvoiceExpenseAllocationMode)
+        mode As SilaInvoiceExpenseAllocationMode)
         Dim document = Load(con, tx, invoice, sheet, True)
         Dim raw = ReadRaw(con, tx, invoice, sheet)
         Dim header = ReadHeader(con, tx, invoice, sheet, True, True)
@@ -139,7 +139,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
                     mode, False, Nothing)
     End Sub
     Private Shared Sub ValidateContributionIdentity(
-        outputs As List(Of VelratoManufacturingBatchOutput), raw As DataTable,
+        outputs As List(Of SilaManufacturingBatchOutput), raw As DataTable,
         parts As List(Of VelratoManufacturingBatchContribution))
         Dim outputIds = New HashSet(Of Long)(outputs.Select(
             Function(output) output.OutputLineID))
@@ -191,7 +191,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
     End Sub
 
     Public Shared Function PreviewJointCosts(
-        outputs As IEnumerable(Of VelratoManufacturingBatchOutput),
+        outputs As IEnumerable(Of SilaManufacturingBatchOutput),
         estimatedUnitPrices As IDictionary(Of Long, Decimal),
         materialTotal As Decimal, expenseTotal As Decimal) _
         As VelratoManufacturingBatchCostResult
@@ -261,7 +261,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
     End Function
 
     Private Shared Function JointEstimatedPrices(
-        outputs As IEnumerable(Of VelratoManufacturingBatchOutput)) As Dictionary(Of Long, Decimal)
+        outputs As IEnumerable(Of SilaManufacturingBatchOutput)) As Dictionary(Of Long, Decimal)
         Dim result As New Dictionary(Of Long, Decimal)()
         For Each output In outputs
             ' Every output must use relative-value allocation and have an estimated price.

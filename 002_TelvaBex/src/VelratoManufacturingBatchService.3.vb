@@ -4,7 +4,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
     ''' Checks the drawn raw lines and the product contributions, then prices the outputs.
     ''' Contribution costs are left at zero.
     ''' </summary>
-    Private Shared Function PreviewJointRawCosts(outputs As IEnumerable(Of VelratoManufacturingBatchOutput), _
+    Private Shared Function PreviewJointRawCosts(outputs As IEnumerable(Of SilaManufacturingBatchOutput), _
                                                  rawLines As DataTable, _
                                                  contributions As IEnumerable(Of VelratoManufacturingBatchContribution), _
                                                  totalExpenses As Decimal) As VelratoManufacturingBatchCostResult
@@ -59,7 +59,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
         result.Contributions = contributionList
         Return result
     End Function
-    Private Shared Function IncompleteJointDraft(outputs As IList(Of VelratoManufacturingBatchOutput), _
+    Private Shared Function IncompleteJointDraft(outputs As IList(Of SilaManufacturingBatchOutput), _
                                                  contributions As IEnumerable(Of VelratoManufacturingBatchContribution), _
                                                  totalExpenses As Decimal) As VelratoManufacturingBatchCostResult
         Dim outputList = outputs.Select(Function(output) output.Copy()).ToList()

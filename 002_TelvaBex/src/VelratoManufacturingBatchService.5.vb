@@ -7,7 +7,7 @@ Imports System.Linq
 
 Partial Public NotInheritable Class VelratoManufacturingBatchService
 
-    Public Sub AddOutput(invoiceID As Long, sheetType As Long, output As VelratoManufacturingBatchOutput, Optional storeID As Long = 0, Optional loadRecipe As Boolean = False)
+    Public Sub AddOutput(invoiceID As Long, sheetType As Long, output As SilaManufacturingBatchOutput, Optional storeID As Long = 0, Optional loadRecipe As Boolean = False)
         WithConnection(Sub(con, tx)
                            ' A new output must arrive unsaved, with OutputLineID 0; any other ID
                            ' is rejected before anything is read or written.
@@ -21,7 +21,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
                            ' take the document's setting, so every output on the sheet uses one
                            ' mode.
                            If document.Outputs.Count > 0 Then copy.UseRelativeValueAllocation = document.UseRelativeValueAllocation
-                           PersistJointCostMode(con, tx, invoiceID, sheetType, New List(Of VelratoManufacturingBatchOutput) From {copy})
+                           PersistJointCostMode(con, tx, invoiceID, sheetType, New List(Of SilaManufacturingBatchOutput) From {copy})
                            ValidateOutput(con, tx, copy)
                            GuardOutputStorePermission(con, tx, sheetType, header, copy, Nothing)
                            If copy.CostCenterID = 0 Then copy.CostCenterID = Convert.ToInt64(N(header, "TreeCostID", 0D))
@@ -36,7 +36,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
                        End Sub)
     End Sub
 
-    Public Sub UpdateOutput(invoiceID As Long, sheetType As Long, output As VelratoManufacturingBatchOutput, Optional storeID As Long = 0, Optional incremental As Boolean = False)
+    Public Sub UpdateOutput(invoiceID As Long, sheetType As Long, output As SilaManufacturingBatchOutput, Optional storeID As Long = 0, Optional incremental As Boolean = False)
         WithConnection(Sub(con, tx)
                            Dim document = Load(con, tx, invoiceID, sheetType, True)
                            Dim header = ReadHeader(con, tx, invoiceID, sheetType, True, True)
@@ -126,7 +126,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
                                    Next
                                    ' Raw is read again so the preview sees the quantities just
                                    ' rebuilt.
-                                   PreviewCosts(document.Outputs, ReadRaw(con, tx, invoiceID, sheetType), copy, 0D, VelratoInvoiceExpenseAllocationMode.ByValue, True)
+                                   PreviewCosts(document.Outputs, ReadRaw(con, tx, invoiceID, sheetType), copy, 0D, SilaInvoiceExpenseAllocationMode.ByValue, True)
                                End If
                            Else
                                Throw New DBConcurrencyException("هوية أحد تخصيصات الخام لا تخص المذكرة أو مكررة.")

@@ -7,7 +7,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
         tx As SqlTransaction,
         invoice As Long,
         sheet As Long,
-        output As VelratoManufacturingBatchOutput,
+        output As SilaManufacturingBatchOutput,
         rawStore As Long,
         header As DataRow,
         Optional replaceManual As Boolean = False)

@@ -5,7 +5,7 @@ Imports System.Data.SqlClient
 Imports System.Globalization
 
 Partial Public NotInheritable Class VelratoManufacturingBatchService
-    Private Shared Sub ValidateDemandCapacity(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, output As VelratoManufacturingBatchOutput)
+    Private Shared Sub ValidateDemandCapacity(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, output As SilaManufacturingBatchOutput)
         ' A new output has no ID yet, so no sales can be booked against it.
         If output.OutputLineID <= 0 Then Return
         ' The range lock holds the booked demand rows until the transaction ends, so no new sales
@@ -35,7 +35,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
         If dr Is Nothing OrElse dr.Table Is Nothing OrElse Not dr.Table.Columns.Contains("ChangeStore") OrElse dr.IsNull("ChangeStore") Then Return False
         Return VelratoPermissionEvaluator.CanExecuteLegacyField("ChangeStore", False)
     End Function
-    Private Shared Sub GuardOutputStorePermission(con As SqlConnection, tx As SqlTransaction, sheet As Long, header As DataRow, output As VelratoManufacturingBatchOutput, previous As VelratoManufacturingBatchOutput)
+    Private Shared Sub GuardOutputStorePermission(con As SqlConnection, tx As SqlTransaction, sheet As Long, header As DataRow, output As SilaManufacturingBatchOutput, previous As SilaManufacturingBatchOutput)
         Dim defaultOrSaved As Long
         ' The store already saved on the output takes priority over the sheet default.
         If previous IsNot Nothing Then
@@ -124,7 +124,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
         Return value IsNot Nothing AndAlso value IsNot DBNull.Value AndAlso Convert.ToBoolean(value)
     End Function
 
-    Public Shared Function JointPricesComplete(outputs As IEnumerable(Of VelratoManufacturingBatchOutput)) As Boolean
+    Public Shared Function JointPricesComplete(outputs As IEnumerable(Of SilaManufacturingBatchOutput)) As Boolean
         Dim rows = outputs.ToList()
         ' An empty list, or any output with a missing or negative price, counts as incomplete.
         If rows.Count = 0 OrElse rows.Any(Function(output) Not output.EstimatedUnitPrice.HasValue OrElse output.EstimatedUnitPrice.Value < 0D) Then Return False
@@ -133,7 +133,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
         Return rows.Sum(Function(output) output.Quantity * output.EstimatedUnitPrice.Value) > 0D
     End Function
 
-    Private Shared Sub PersistJointCostMode(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, outputs As IList(Of VelratoManufacturingBatchOutput))
+    Private Shared Sub PersistJointCostMode(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, outputs As IList(Of SilaManufacturingBatchOutput))
         Dim relative As Boolean = outputs.Any(Function(output) output.UseRelativeValueAllocation)
         ' All outputs must use the same mode. An empty list counts as non-relative.
         If relative AndAlso outputs.Any(Function(output) Not output.UseRelativeValueAllocation) Then Throw New InvalidOperationException("اختر أسلوب توزيع واحدًا لكل منتجات المذكرة.")
@@ -148,7 +148,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
         Execute(con, tx, "UPDATE dbo.TblManufacturingBatch SET RelativeValueAllocation=@relative WHERE FatoraID=@invoice AND DocumentType=@sheet; IF @@ROWCOUNT<>1 THROW 51071,N'تغيرت مذكرة التصنيع قبل حفظ أسلوب التوزيع.',1;", "@relative", relative, "@invoice", invoice, "@sheet", sheet)
     End Sub
 
-    Private Shared Sub PersistJointOutput(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, output As VelratoManufacturingBatchOutput)
+    Private Shared Sub PersistJointOutput(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, output As SilaManufacturingBatchOutput)
         If Not JointCostSchemaAvailable(con, tx) Then
             ' Without the joint-cost columns, any relative flag or nonzero shared cost would be
             ' lost, so the save stops.
@@ -162,15 +162,15 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
         Execute(con, tx, "UPDATE dbo.TblManufacturingBatchOutput SET EstimatedUnitPrice=@price,SharedMaterialCost=@shared WHERE OutputLineID=@line AND FatoraID=@invoice AND DocumentType=@sheet; IF @@ROWCOUNT<>1 THROW 51071,N'تغير منتج المذكرة قبل حفظ التكلفة.',1;", "@price", If(output.EstimatedUnitPrice.HasValue, CObj(output.EstimatedUnitPrice.Value), DBNull.Value), "@shared", If(output.UseRelativeValueAllocation, output.SharedMaterialCost, 0D), "@line", output.OutputLineID, "@invoice", invoice, "@sheet", sheet)
     End Sub
 
-    Private Shared Sub EnsureMetadata(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, mode As VelratoInvoiceExpenseAllocationMode, anchor As Long?)
+    Private Shared Sub EnsureMetadata(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, mode As SilaInvoiceExpenseAllocationMode, anchor As Long?)
         ' This blocks undefined enum values before their integer is written.
-        If Not [Enum].IsDefined(GetType(VelratoInvoiceExpenseAllocationMode), mode) Then Throw New ArgumentOutOfRangeException(NameOf(mode))
+        If Not [Enum].IsDefined(GetType(SilaInvoiceExpenseAllocationMode), mode) Then Throw New ArgumentOutOfRangeException(NameOf(mode))
         ' The range lock makes the exists-then-insert step atomic under concurrent saves. A new
         ' batch row starts at Version 1, and an existing row keeps its Version.
         Execute(con, tx, "IF NOT EXISTS(SELECT 1 FROM dbo.TblManufacturingBatch WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@invoice AND DocumentType=@sheet) INSERT dbo.TblManufacturingBatch(FatoraID,DocumentType,Version,AllocationMode,AnchorMovementID) VALUES(@invoice,@sheet,1,@mode,@anchor); ELSE UPDATE dbo.TblManufacturingBatch SET AllocationMode=@mode,AnchorMovementID=@anchor WHERE FatoraID=@invoice AND DocumentType=@sheet; UPDATE dbo.TblFatora SET ManufacturingBatchVersion=1,ExpenseAllocationMode=@mode WHERE FatoraID=@invoice AND DocumentType=@sheet;", "@invoice", invoice, "@sheet", sheet, "@mode", CInt(mode), "@anchor", If(anchor.HasValue, CObj(anchor.Value), DBNull.Value))
     End Sub
 
-    Private Shared Sub PersistOutput(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, output As VelratoManufacturingBatchOutput, currency As Long, rate As Decimal)
+    Private Shared Sub PersistOutput(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, output As SilaManufacturingBatchOutput, currency As Long, rate As Decimal)
         ' Zero in Quantity, BaseQuantity or rate throws DivideByZeroException here. Example: a
         ' cost of 1200 at rate 4 for quantity 10 gives CurrSar 30, Sar 120 and Sum 300.
         ' IsEntajRow=1 marks the row as an output, so the tracked-raw checks skip it.
@@ -191,7 +191,7 @@ Partial Public NotInheritable Class VelratoManufacturingBatchService
         PersistJointOutput(con, tx, invoice, sheet, output)
     End Sub
 
-    Private Shared Sub EnsureLegacyContributions(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, outputs As List(Of VelratoManufacturingBatchOutput))
+    Private Shared Sub EnsureLegacyContributions(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, outputs As List(Of SilaManufacturingBatchOutput))
         For Each output In outputs
             ' This only adds metadata rows that are missing, with RecipeLoaded and
             ' DirectMaterialCost set to 0. Existing rows are not touched.

@@ -48,7 +48,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
             Return Query(con, Nothing, "SELECT UnitID,UnitName,UnitKmia FROM dbo.TblUnity WHERE ItemID=@item AND UnitKmia>0 ORDER BY UnitDefult DESC,UnitKmia,UnitID", "@item", itemID)
         End Using
     End Function
-    Public Shared Function Preview(ByVal connectionString As String, ByVal selection As VelratoManufacturingDemandSelection, ByVal mode As VelratoManufacturingDemandMode, ByVal cutoffDate As Date, Optional ByVal manualReturnMaps As IEnumerable(Of VelratoManufacturingDemandReturnMap) = Nothing) As VelratoManufacturingDemandPreviewResult
+    Public Shared Function Preview(ByVal connectionString As String, ByVal selection As VelratoManufacturingDemandSelection, ByVal mode As SilaManufacturingDemandMode, ByVal cutoffDate As Date, Optional ByVal manualReturnMaps As IEnumerable(Of SilaManufacturingDemandReturnMap) = Nothing) As VelratoManufacturingDemandPreviewResult
         EnsureCreatePermission()
         If selection Is Nothing OrElse (selection.MovementIDs.Count = 0 AndAlso selection.Invoices.Count = 0) Then Throw New ArgumentException("حدد سطور حركة أو فواتير أولاً.")
         Using con As New SqlConnection(connectionString)
@@ -84,7 +84,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
                     If fresh.Returns.Any(Function(r) r.Unresolved <> 0D) Then Throw New DBConcurrencyException("تغيرت المردودات؛ أعد تسويتها في المعاينة.")
                     ' In net-sales mode, production may not be dated after the earliest selected
                     ' sale. ProductionDate of the fresh preview is that sale's date.
-                    If preview.Mode = VelratoManufacturingDemandMode.NetSelectedSales AndAlso productionDate.Date > fresh.ProductionDate.Date Then
+                    If preview.Mode = SilaManufacturingDemandMode.NetSelectedSales AndAlso productionDate.Date > fresh.ProductionDate.Date Then
                         Throw New InvalidOperationException("تاريخ الإنتاج يجب ألا يلي أول بيع محدد؛ اختر يوم أول بيع أو يومًا أسبق.")
                     End If
                     Dim creationRows = preview.Rows.Where(Function(r) r.Include).ToList()
@@ -127,11 +127,11 @@ Public NotInheritable Class VelratoManufacturingDemandService
                     ' InsertValues drops any key that is not an insertable column of TblFatora.
                     ' The header can therefore carry columns that some databases lack.
                     ' DocumentWait=1 stores the document as a draft.
-                    InsertValues(con, tx, "TblFatora", New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {{"FatoraID", invoice}, {"DocumentType", sheetID}, {"DocumentNo", serial}, {"DocumentDate", productionDate.Date}, {"SaveUser", user}, {"SaveDate", now.Date}, {"SaveTime", now.TimeOfDay}, {"DocumentWait", 1}, {"Del", 0}, {"FatoraType", 0}, {"FatoraBusy", 1}, {"QaidID", 0}, {"ExpenseAllocationMode", 0}, {"TreeID", 0}, {"TreeCostID", SecurityNumber("TreeCostID")}, {"CurrID", CLng(TelvaBexModule.SysCurrID)}, {"CurrSarf", 1D}, {"StoreID", rawStore}, {"FatoraNote", "مذكرة تصنيع من " & If(preview.Mode = VelratoManufacturingDemandMode.NetSelectedSales, "صافي المبيعات المحددة", "العجز المخزني المحدد")}, {"FatoraTotal", 0D}, {"FatoraAlkhasm", 0D}, {"FatoraAlsafy", 0D}, {"FatoraAlmadfo", 0D}, {"FatoraAlbaqy", 0D}, {"CurrFatoraTotal", 0D}, {"CurrFatoraAlkhasm", 0D}, {"CurrFatoraAlsafy", 0D}, {"CurrFatoraAlmadfo", 0D}, {"CurrFatoraAlbaqy", 0D}, {"FatoraAlmadfoCard", 0D}, {"CurrFatoraAlmadfoCard", 0D}, {"TreeID_Khazena", 0}, {"TreeID_Card", 0}, {"TalabyaID", 0}, {"FromStoreID", 0}, {"ToStoreID", 0}, {"FromTreeCostID", 0}, {"ToTreeCostID", 0}, {"GarmetraAmalID", 0}, {"TreeID_Mandob", 0}, {"ShippingComID", 0}, {"FatoraTotalCost", 0D}})
-                    Dim outputs As New List(Of VelratoManufacturingBatchOutput)
+                    InsertValues(con, tx, "TblFatora", New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {{"FatoraID", invoice}, {"DocumentType", sheetID}, {"DocumentNo", serial}, {"DocumentDate", productionDate.Date}, {"SaveUser", user}, {"SaveDate", now.Date}, {"SaveTime", now.TimeOfDay}, {"DocumentWait", 1}, {"Del", 0}, {"FatoraType", 0}, {"FatoraBusy", 1}, {"QaidID", 0}, {"ExpenseAllocationMode", 0}, {"TreeID", 0}, {"TreeCostID", SecurityNumber("TreeCostID")}, {"CurrID", CLng(TelvaBexModule.SysCurrID)}, {"CurrSarf", 1D}, {"StoreID", rawStore}, {"FatoraNote", "مذكرة تصنيع من " & If(preview.Mode = SilaManufacturingDemandMode.NetSelectedSales, "صافي المبيعات المحددة", "العجز المخزني المحدد")}, {"FatoraTotal", 0D}, {"FatoraAlkhasm", 0D}, {"FatoraAlsafy", 0D}, {"FatoraAlmadfo", 0D}, {"FatoraAlbaqy", 0D}, {"CurrFatoraTotal", 0D}, {"CurrFatoraAlkhasm", 0D}, {"CurrFatoraAlsafy", 0D}, {"CurrFatoraAlmadfo", 0D}, {"CurrFatoraAlbaqy", 0D}, {"FatoraAlmadfoCard", 0D}, {"CurrFatoraAlmadfoCard", 0D}, {"TreeID_Khazena", 0}, {"TreeID_Card", 0}, {"TalabyaID", 0}, {"FromStoreID", 0}, {"ToStoreID", 0}, {"FromTreeCostID", 0}, {"ToTreeCostID", 0}, {"GarmetraAmalID", 0}, {"TreeID_Mandob", 0}, {"ShippingComID", 0}, {"FatoraTotalCost", 0D}})
+                    Dim outputs As New List(Of SilaManufacturingBatchOutput)
                     For i = 0 To creationRows.Count - 1
                         Dim x = creationRows(i)
-                        outputs.Add(New VelratoManufacturingBatchOutput() With {.ItemID = x.ItemID, .ItemName = x.ItemName, .Quantity = x.Quantity, .UnitID = x.UnitID, .UnitFactor = x.UnitFactor, .StoreID = x.StoreID, .CostCenterID = SecurityNumber("TreeCostID"), .OverheadPercent = x.OverheadPercent, .SortOrder = i})
+                        outputs.Add(New SilaManufacturingBatchOutput() With {.ItemID = x.ItemID, .ItemName = x.ItemName, .Quantity = x.Quantity, .UnitID = x.UnitID, .UnitFactor = x.UnitFactor, .StoreID = x.StoreID, .CostCenterID = SecurityNumber("TreeCostID"), .OverheadPercent = x.OverheadPercent, .SortOrder = i})
                     Next
 
                     Dim anchor As Long? = Nothing
@@ -146,7 +146,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
                     For i = 0 To creationRows.Count - 1
                         ' Stock-shortage drafts do not reserve sale movements. Only net-sales mode
                         ' writes demand links.
-                        If preview.Mode <> VelratoManufacturingDemandMode.NetSelectedSales Then Continue For
+                        If preview.Mode <> SilaManufacturingDemandMode.NetSelectedSales Then Continue For
                         Dim requested = creationRows(i).RequestedBaseQuantity
                         ' SortOrder was set to the index in creationRows, which is how each saved
                         ' output line is matched back to its requested row.
@@ -170,7 +170,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
                     ' snapshot passed to the operation record includes them.
                     draft = VelratoManufacturingBatchService.Load(con, tx, invoice, sheetID, True)
                     Using VelratoManufacturingBatchService.EnterBatchWriter(con, tx)
-                        VelratoInvoiceDocumentPostingService.RecordManufacturingOperation(con, tx, invoice, sheetID, If(preview.Mode = VelratoManufacturingDemandMode.NetSelectedSales, "إنشاء تصنيع من المبيعات", "إنشاء تصنيع من عجز المخزون"), Nothing, draft.Snapshot)
+                        VelratoInvoiceDocumentPostingService.RecordManufacturingOperation(con, tx, invoice, sheetID, If(preview.Mode = SilaManufacturingDemandMode.NetSelectedSales, "إنشاء تصنيع من المبيعات", "إنشاء تصنيع من عجز المخزون"), Nothing, draft.Snapshot)
                     End Using
                     tx.Commit()
                     Return draft
@@ -282,7 +282,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
             If returned > D(row, "KmiaPay") Then Throw New DBConcurrencyException("إجمالي تسويات مردودات أحد مصادر البيع يتجاوز كميته الحالية؛ صحح الربط قبل اعتماد أو استعادة الإنتاج.")
         Next
     End Sub
-    Private Shared Function BuildPreview(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal selection As VelratoManufacturingDemandSelection, ByVal mode As VelratoManufacturingDemandMode, ByVal cutoffDate As Date, ByVal manualMaps As IEnumerable(Of VelratoManufacturingDemandReturnMap)) As VelratoManufacturingDemandPreviewResult
+    Private Shared Function BuildPreview(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal selection As VelratoManufacturingDemandSelection, ByVal mode As SilaManufacturingDemandMode, ByVal cutoffDate As Date, ByVal manualMaps As IEnumerable(Of SilaManufacturingDemandReturnMap)) As VelratoManufacturingDemandPreviewResult
         If Not SchemaReady(con, tx) Then Throw New InvalidOperationException("يلزم تحديث جداول التصنيع المجمّع قبل استخدام اقتراح الإنتاج.")
         ' Reading by movement and reading by invoice are gated by different source-report
         ' permissions.
@@ -291,14 +291,14 @@ Public NotInheritable Class VelratoManufacturingDemandService
         ' on the same connection.
         CreateSelectionTables(con, tx, selection)
         Dim result As New VelratoManufacturingDemandPreviewResult With {.Selection = selection, .Mode = mode, .CutoffDate = cutoffDate, .PermissionIdentity = VelratoWorkspaceAuthorizationService.CurrentPermissionIdentity(), .ProductionDate = cutoffDate, .DatabaseIdentity = Convert.ToString(Scalar(con, tx, "SELECT CONVERT(nvarchar(128),SERVERPROPERTY('ServerName'))+N'|'+DB_NAME()"), CultureInfo.InvariantCulture)}
-        Dim movements = ReadMovements(con, tx, " AND (EXISTS(SELECT 1 FROM #DemandMovements x WHERE x.ID=h.IDNumber) OR EXISTS(SELECT 1 FROM #DemandInvoices x WHERE x.DocumentType=h.DocumentType AND x.FatoraID=h.FatoraID))", mode = VelratoManufacturingDemandMode.NetSelectedSales)
+        Dim movements = ReadMovements(con, tx, " AND (EXISTS(SELECT 1 FROM #DemandMovements x WHERE x.ID=h.IDNumber) OR EXISTS(SELECT 1 FROM #DemandInvoices x WHERE x.DocumentType=h.DocumentType AND x.FatoraID=h.FatoraID))", mode = SilaManufacturingDemandMode.NetSelectedSales)
         Dim returnedMovementNumbers = New HashSet(Of Long)(movements.Rows.Cast(Of DataRow)().Select(Function(r) L(r, "IDNumber")))
         ' Selected movement IDs that ReadMovements did not return are counted as skipped. These
         ' were filtered out as unposted, deleted, stopped, hidden or not accessible.
         result.SkippedNotPosted = selection.MovementIDs.Where(Function(id) id > 0).Distinct().Count(Function(id) Not returnedMovementNumbers.Contains(id))
         ' Shortage mode ignores returns and links and works from stock balances per item and
         ' store.
-        If mode = VelratoManufacturingDemandMode.StockShortage Then
+        If mode = SilaManufacturingDemandMode.StockShortage Then
             BuildShortages(con, tx, movements, result) : result.SourceSnapshot = SourceSnapshot(con, tx, result) : Return result
         End If
         Dim salesRows = movements.Rows.Cast(Of DataRow)().Where(Function(r) L(r, "FormType") = 1).ToList()
@@ -334,7 +334,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
         For Each g In eligible.GroupBy(Function(s) s.ItemID.ToString(CultureInfo.InvariantCulture) & ":" & s.StoreID.ToString(CultureInfo.InvariantCulture))
             Dim first = g.First()
             Dim unit = DefaultUnit(con, tx, first.ItemID)
-            Dim row As New VelratoManufacturingDemandRow() With {.ItemID = first.ItemID, .ItemName = first.ItemName, .SourceStoreID = first.StoreID, .SourceStoreName = first.StoreName, .StoreID = first.StoreID, .UnitID = L(unit, "UnitID"), .UnitName = Convert.ToString(unit("UnitName")), .UnitFactor = D(unit, "UnitKmia"), .GrossQuantity = g.Sum(Function(s) s.BaseQuantity), .ReturnQuantity = g.Sum(Function(s) s.ReturnQuantity), .CoveredQuantity = g.Sum(Function(s) s.CoveredQuantity), .ReservedQuantity = g.Sum(Function(s) s.ReservedQuantity), .AvailableBaseQuantity = g.Sum(Function(s) s.Available), .HasRecipe = HasRecipe(con, tx, first.ItemID), .Sources = g.ToList()}
+            Dim row As New SilaManufacturingDemandRow() With {.ItemID = first.ItemID, .ItemName = first.ItemName, .SourceStoreID = first.StoreID, .SourceStoreName = first.StoreName, .StoreID = first.StoreID, .UnitID = L(unit, "UnitID"), .UnitName = Convert.ToString(unit("UnitName")), .UnitFactor = D(unit, "UnitKmia"), .GrossQuantity = g.Sum(Function(s) s.BaseQuantity), .ReturnQuantity = g.Sum(Function(s) s.ReturnQuantity), .CoveredQuantity = g.Sum(Function(s) s.CoveredQuantity), .ReservedQuantity = g.Sum(Function(s) s.ReservedQuantity), .AvailableBaseQuantity = g.Sum(Function(s) s.Available), .HasRecipe = HasRecipe(con, tx, first.ItemID), .Sources = g.ToList()}
             ' Base quantity is converted to the default unit and truncated, not rounded, to 3
             ' decimals. For example, 10 base units at factor 3 give 3.333. The output never asks
             ' for more than is available.
@@ -362,14 +362,14 @@ Public NotInheritable Class VelratoManufacturingDemandService
                 Continue For
             End If
             Dim unit = DefaultUnit(con, tx, itemID)
-            Dim item As New VelratoManufacturingDemandRow() With {.ItemID = itemID, .ItemName = Convert.ToString(r("ItemName")), .SourceStoreID = storeID, .SourceStoreName = Convert.ToString(r("StoreName")), .StoreID = storeID, .UnitID = L(unit, "UnitID"), .UnitName = Convert.ToString(unit("UnitName")), .UnitFactor = D(unit, "UnitKmia"), .GrossQuantity = Math.Max(0D, -netBalance), .ReservedQuantity = reserved, .AvailableBaseQuantity = shortage, .HasRecipe = HasRecipe(con, tx, itemID), .Include = shortage > 0D}
+            Dim item As New SilaManufacturingDemandRow() With {.ItemID = itemID, .ItemName = Convert.ToString(r("ItemName")), .SourceStoreID = storeID, .SourceStoreName = Convert.ToString(r("StoreName")), .StoreID = storeID, .UnitID = L(unit, "UnitID"), .UnitName = Convert.ToString(unit("UnitName")), .UnitFactor = D(unit, "UnitKmia"), .GrossQuantity = Math.Max(0D, -netBalance), .ReservedQuantity = reserved, .AvailableBaseQuantity = shortage, .HasRecipe = HasRecipe(con, tx, itemID), .Include = shortage > 0D}
             item.Quantity = Math.Truncate(shortage / item.UnitFactor * 1000D) / 1000D : result.Rows.Add(item)
         Next
         result.Warnings.Add("العجز محسوب من جميع الحركات المخزنية المعتمدة حتى التاريخ المحدد، مع خصم كميات مسودات الإنتاج الحالية.")
     End Sub
-    Private Shared Sub LoadReturns(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal result As VelratoManufacturingDemandPreviewResult, ByVal manualMaps As IEnumerable(Of VelratoManufacturingDemandReturnMap))
+    Private Shared Sub LoadReturns(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal result As VelratoManufacturingDemandPreviewResult, ByVal manualMaps As IEnumerable(Of SilaManufacturingDemandReturnMap))
         ' Manual maps are used only for returns that have no saved mapping yet.
-        Dim manualList = If(manualMaps Is Nothing, Enumerable.Empty(Of VelratoManufacturingDemandReturnMap)(), manualMaps).ToList(), eligibleSources = result.Sources.Where(Function(s) s.Selected).ToList()
+        Dim manualList = If(manualMaps Is Nothing, Enumerable.Empty(Of SilaManufacturingDemandReturnMap)(), manualMaps).ToList(), eligibleSources = result.Sources.Where(Function(s) s.Selected).ToList()
         If eligibleSources.Count = 0 Then Return
         ' Unlinked returns are searched from the earliest selected sale date onward.
         Dim since = eligibleSources.Min(Function(s) s.DocumentDate).Date
@@ -386,7 +386,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
                 Continue For
             End If
             ' Returns with no positive KmiaShra are skipped and never enter Returns.
-            Dim returned As New VelratoManufacturingDemandReturn With {.MovementID = L(mv, "IDNumber"), .DocumentType = L(mv, "DocumentType"), .FatoraID = L(mv, "FatoraID"), .ItemID = itemID, .SheetName = Convert.ToString(mv("SheetName")), .ItemName = Convert.ToString(mv("ItemName")), .DocumentDate = Convert.ToDateTime(mv("DocumentDate")).Date, .BaseQuantity = D(mv, "KmiaShra"), .LinkedSourceSheet = L(mv, "FatoraDocumentType"), .LinkedSourceInvoice = L(mv, "FatoraPayShraID")} : If returned.BaseQuantity <= 0D Then Continue For
+            Dim returned As New SilaManufacturingDemandReturn With {.MovementID = L(mv, "IDNumber"), .DocumentType = L(mv, "DocumentType"), .FatoraID = L(mv, "FatoraID"), .ItemID = itemID, .SheetName = Convert.ToString(mv("SheetName")), .ItemName = Convert.ToString(mv("ItemName")), .DocumentDate = Convert.ToDateTime(mv("DocumentDate")).Date, .BaseQuantity = D(mv, "KmiaShra"), .LinkedSourceSheet = L(mv, "FatoraDocumentType"), .LinkedSourceInvoice = L(mv, "FatoraPayShraID")} : If returned.BaseQuantity <= 0D Then Continue For
             Dim hasValidHeaderLink = ValidSaleHeaderLink(con, tx, returned.LinkedSourceSheet, returned.LinkedSourceInvoice)
             ' A return may only be mapped to sale rows of the same item dated on or before it.
             ' When its header names a valid sale, it is further limited to that invoice.
@@ -399,7 +399,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
             returned.Maps = If(currentMaps.Count > 0, currentMaps, manualList.Where(Function(m) m.ReturnMovementID = returned.MovementID AndAlso m.ReturnDocumentType = returned.DocumentType AndAlso m.ReturnFatoraID = returned.FatoraID).ToList())
             ' With a valid header link and exactly one candidate row, the whole return is mapped
             ' to it automatically.
-            If returned.Maps.Count = 0 AndAlso hasValidHeaderLink AndAlso returned.Candidates.Count = 1 Then Dim only = returned.Candidates(0) : returned.Maps.Add(New VelratoManufacturingDemandReturnMap With {.ReturnDocumentType = returned.DocumentType, .ReturnFatoraID = returned.FatoraID, .ReturnMovementID = returned.MovementID, .SourceDocumentType = only.DocumentType, .SourceFatoraID = only.FatoraID, .SourceMovementID = only.MovementID, .Quantity = returned.BaseQuantity})
+            If returned.Maps.Count = 0 AndAlso hasValidHeaderLink AndAlso returned.Candidates.Count = 1 Then Dim only = returned.Candidates(0) : returned.Maps.Add(New SilaManufacturingDemandReturnMap With {.ReturnDocumentType = returned.DocumentType, .ReturnFatoraID = returned.FatoraID, .ReturnMovementID = returned.MovementID, .SourceDocumentType = only.DocumentType, .SourceFatoraID = only.FatoraID, .SourceMovementID = only.MovementID, .Quantity = returned.BaseQuantity})
             For Each map In returned.Maps
                 Dim candidate = returned.Candidates.SingleOrDefault(Function(s) s.MovementID = map.SourceMovementID AndAlso s.DocumentType = map.SourceDocumentType AndAlso s.FatoraID = map.SourceFatoraID)
                 ' Each map must name an allowed candidate and carry a positive quantity with at
@@ -417,7 +417,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
             If source.ReturnQuantity + resolved > source.BaseQuantity Then Throw New InvalidOperationException("كمية مردودات سطر البيع تتجاوز كميته؛ راجع الربط قبل الإنتاج.")
         Next
     End Sub
-    Private Shared Sub PersistReturnMaps(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal returns As IEnumerable(Of VelratoManufacturingDemandReturn))
+    Private Shared Sub PersistReturnMaps(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal returns As IEnumerable(Of SilaManufacturingDemandReturn))
         For Each returned In returns
             If returned.Unresolved <> 0D Then Throw New InvalidOperationException("المردود غير موزع بالكامل.")
             ' Returns with saved maps are skipped so existing rows are not inserted twice.
@@ -427,7 +427,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
             Next
         Next
     End Sub
-    Private Shared Sub ReadCoverage(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal sources As IEnumerable(Of VelratoManufacturingDemandSource))
+    Private Shared Sub ReadCoverage(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal sources As IEnumerable(Of SilaManufacturingDemandSource))
         ' Links owned by posted documents count as covered. Links owned by drafts count as
         ' reserved.
         Dim coverage = Query(con, tx, "SELECT l.SourceDocumentType,l.SourceFatoraID,l.SourceMovementID,SUM(CASE WHEN f.DocumentWait=0 THEN l.Quantity ELSE 0 END) Covered,SUM(CASE WHEN f.DocumentWait=1 THEN l.Quantity ELSE 0 END) Reserved FROM dbo.TblManufacturingDemandLink l JOIN dbo.TblFatora f ON f.FatoraID=l.FatoraID AND f.DocumentType=l.DocumentType WHERE ISNULL(l.Del,0)=0 AND ISNULL(f.Del,0)=0 GROUP BY l.SourceDocumentType,l.SourceFatoraID,l.SourceMovementID")
@@ -444,7 +444,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
         Dim b As New StringBuilder(), lastDailySql As String = "EXISTS(SELECT 1 FROM #DemandSnapshot x WHERE x.ID=h.IDNumber)"
         ' In shortage mode the snapshot covers every posted movement of each item and store up to
         ' the cutoff, plus draft batch output rows. This mirrors the shortage formula.
-        If result.Mode = VelratoManufacturingDemandMode.StockShortage Then lastDailySql = "EXISTS(SELECT 1 FROM #DemandScope x WHERE x.ItemID=h.ItemID AND x.StoreID=h.StoreID) AND ((f.DocumentWait=0 AND f.DocumentDate<@until) OR (f.DocumentWait=1 AND h.IsEntajRow=1 AND EXISTS(SELECT 1 FROM dbo.TblManufacturingBatch b WHERE b.FatoraID=h.FatoraID AND b.DocumentType=h.DocumentType)))"
+        If result.Mode = SilaManufacturingDemandMode.StockShortage Then lastDailySql = "EXISTS(SELECT 1 FROM #DemandScope x WHERE x.ItemID=h.ItemID AND x.StoreID=h.StoreID) AND ((f.DocumentWait=0 AND f.DocumentDate<@until) OR (f.DocumentWait=1 AND h.IsEntajRow=1 AND EXISTS(SELECT 1 FROM dbo.TblManufacturingBatch b WHERE b.FatoraID=h.FatoraID AND b.DocumentType=h.DocumentType)))"
         ' The server, database, mode and cutoff are hashed in. A preview from another database or
         ' with another cutoff cannot match.
         b.Append(result.DatabaseIdentity).Append("|").Append(result.Mode.ToString()).Append("|").Append(result.CutoffDate.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)).AppendLine()
@@ -530,7 +530,7 @@ Public NotInheritable Class VelratoManufacturingDemandService
         Return If(Scalar(con, tx, "SELECT COL_LENGTH(N'dbo.TblStore',N'Del')") IsNot DBNull.Value, " AND ISNULL(s.Del,0)<>1", "")
     End Function
 
-    Private Shared Sub ValidateUnit(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal row As VelratoManufacturingDemandRow)
+    Private Shared Sub ValidateUnit(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal row As SilaManufacturingDemandRow)
         Dim unit = Query(con, tx, "SELECT UnitKmia FROM dbo.TblUnity WHERE ItemID=@item AND UnitID=@unit AND UnitKmia>0", "@item", row.ItemID, "@unit", row.UnitID)
         ' The stored factor must equal the factor saved with the row. A changed factor would alter
         ' the base quantity of the output.
@@ -546,11 +546,11 @@ Public NotInheritable Class VelratoManufacturingDemandService
     Private Shared Function HasRecipe(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal item As Long) As Boolean
         Return Convert.ToInt32(Scalar(con, tx, "SELECT COUNT(*) FROM dbo.TblTarkeba WHERE MontajID=@item", "@item", item), CultureInfo.InvariantCulture) > 0
     End Function
-    Private Shared Function ReadSource(ByVal row As DataRow) As VelratoManufacturingDemandSource
-        Return New VelratoManufacturingDemandSource() With {.MovementID = L(row, "IDNumber"), .DocumentType = L(row, "DocumentType"), .FatoraID = L(row, "FatoraID"), .ItemID = L(row, "ItemID"), .ItemName = Convert.ToString(row("ItemName")), .StoreID = L(row, "StoreID"), .StoreName = Convert.ToString(row("StoreName")), .DocumentDate = Convert.ToDateTime(row("DocumentDate")).Date, .UnitID = L(row, "UnitID"), .UnitName = Convert.ToString(row("UnitName")), .UnitFactor = D(row, "UnitKmia"), .BaseQuantity = D(row, "KmiaPay"), .SheetName = Convert.ToString(row("SheetName"))}
+    Private Shared Function ReadSource(ByVal row As DataRow) As SilaManufacturingDemandSource
+        Return New SilaManufacturingDemandSource() With {.MovementID = L(row, "IDNumber"), .DocumentType = L(row, "DocumentType"), .FatoraID = L(row, "FatoraID"), .ItemID = L(row, "ItemID"), .ItemName = Convert.ToString(row("ItemName")), .StoreID = L(row, "StoreID"), .StoreName = Convert.ToString(row("StoreName")), .DocumentDate = Convert.ToDateTime(row("DocumentDate")).Date, .UnitID = L(row, "UnitID"), .UnitName = Convert.ToString(row("UnitName")), .UnitFactor = D(row, "UnitKmia"), .BaseQuantity = D(row, "KmiaPay"), .SheetName = Convert.ToString(row("SheetName"))}
     End Function
-    Private Shared Function ReadMap(ByVal row As DataRow) As VelratoManufacturingDemandReturnMap
-        Return New VelratoManufacturingDemandReturnMap() With {.ReturnDocumentType = L(row, "ReturnDocumentType"), .ReturnFatoraID = L(row, "ReturnFatoraID"), .ReturnMovementID = L(row, "ReturnMovementID"), .SourceDocumentType = L(row, "SourceDocumentType"), .SourceFatoraID = L(row, "SourceFatoraID"), .SourceMovementID = L(row, "SourceMovementID"), .Quantity = D(row, "Quantity")}
+    Private Shared Function ReadMap(ByVal row As DataRow) As SilaManufacturingDemandReturnMap
+        Return New SilaManufacturingDemandReturnMap() With {.ReturnDocumentType = L(row, "ReturnDocumentType"), .ReturnFatoraID = L(row, "ReturnFatoraID"), .ReturnMovementID = L(row, "ReturnMovementID"), .SourceDocumentType = L(row, "SourceDocumentType"), .SourceFatoraID = L(row, "SourceFatoraID"), .SourceMovementID = L(row, "SourceMovementID"), .Quantity = D(row, "Quantity")}
     End Function
     Private Shared Function SecurityNumber(ByVal name As String) As Long
         ' Returns 0 when no user row is loaded or it lacks the column.

@@ -46,14 +46,14 @@ Public NotInheritable Class VelratoManufacturingBatchDocument
     ''' <summary>
     ''' A new document allocates expenses by value unless set otherwise.
     ''' </summary>
-    Public Property AllocationMode As VelratoInvoiceExpenseAllocationMode = VelratoInvoiceExpenseAllocationMode.ByValue
+    Public Property AllocationMode As SilaInvoiceExpenseAllocationMode = SilaInvoiceExpenseAllocationMode.ByValue
     Public Property WorkOrderLoading As Decimal
     Public Property DiscountPercent As Decimal?
     ''' <summary>
     ''' The three lists start empty rather than Nothing, so a new document can be filled without
     ''' creating them; assigning Nothing replaces them.
     ''' </summary>
-    Public Property Outputs As New List(Of VelratoManufacturingBatchOutput)
+    Public Property Outputs As New List(Of SilaManufacturingBatchOutput)
     Public Property Contributions As New List(Of VelratoManufacturingBatchContribution)
     Public Property DemandLinks As New List(Of VelratoManufacturingDemandLink)
     Public Property Snapshot As String
@@ -69,7 +69,7 @@ Public NotInheritable Class VelratoManufacturingBatchCostResult
     ''' <summary>
     ''' These lists also start empty rather than Nothing.
     ''' </summary>
-    Public Property Outputs As New List(Of VelratoManufacturingBatchOutput)
+    Public Property Outputs As New List(Of SilaManufacturingBatchOutput)
     Public Property Contributions As New List(Of VelratoManufacturingBatchContribution)
     Public Property MaterialTotal As Decimal
     Public Property ExpenseTotal As Decimal

@@ -8,7 +8,7 @@ Imports System.Globalization
 ''' before the row is bound.
 ''' </summary>
 Public NotInheritable Class VelratoManufacturingProductUiRow
-    Public Property Output As VelratoManufacturingBatchOutput
+    Public Property Output As SilaManufacturingBatchOutput
     Public Property UnitName As String = ""
     Public Property StoreName As String = ""
     Public Property QuantityText As String = ""

@@ -301,14 +301,14 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
         Return _rows.Any(Function(row) row.OutputLineID = outputLineID AndAlso Decimal.Round(row.Output.Quantity, 3, MidpointRounding.AwayFromZero) = quantity)
     End Function
 
-    Public Property AllocationMode As VelratoInvoiceExpenseAllocationMode
+    Public Property AllocationMode As SilaInvoiceExpenseAllocationMode
         Get
             ' Index 3 reports ByValue. Other indexes are cast straight to the enum, so the
             ' choice's item order must match the enum values. Math.Max maps a missing selection
             ' (-1) to 0.
-            Return If(RelativeValue, VelratoInvoiceExpenseAllocationMode.ByValue, CType(Math.Max(0, _mode.SelectedIndex), VelratoInvoiceExpenseAllocationMode))
+            Return If(RelativeValue, SilaInvoiceExpenseAllocationMode.ByValue, CType(Math.Max(0, _mode.SelectedIndex), SilaInvoiceExpenseAllocationMode))
         End Get
-        Set(value As VelratoInvoiceExpenseAllocationMode)
+        Set(value As SilaInvoiceExpenseAllocationMode)
             ' The setter suppresses the change event but does not reapply presentation, unlike
             ' SetAllocation.
             _binding = True
@@ -329,11 +329,11 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
         End Get
     End Property
 
-    Public Sub SetAllocation(mode As VelratoInvoiceExpenseAllocationMode, relative As Boolean)
+    Public Sub SetAllocation(mode As SilaInvoiceExpenseAllocationMode, relative As Boolean)
         _binding = True
 
         Try
-            _mode.SelectedIndex = CInt(If(relative, VelratoInvoiceExpenseAllocationMode.Relative, mode))
+            _mode.SelectedIndex = CInt(If(relative, SilaInvoiceExpenseAllocationMode.Relative, mode))
         Finally
             _binding = False
         End Try
@@ -354,7 +354,7 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
         End If
     End Sub
 
-    Public Function GetOutputs() As List(Of VelratoManufacturingBatchOutput)
+    Public Function GetOutputs() As List(Of SilaManufacturingBatchOutput)
         Return _rows.Select(Function(row) row.Output.Copy()).ToList()
     End Function
 
@@ -364,7 +364,7 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
         End Get
     End Property
 
-    Public Sub BindOutputs(outputs As IEnumerable(Of VelratoManufacturingBatchOutput), units As IDictionary(Of Long, String), stores As IDictionary(Of Long, String))
+    Public Sub BindOutputs(outputs As IEnumerable(Of SilaManufacturingBatchOutput), units As IDictionary(Of Long, String), stores As IDictionary(Of Long, String))
         ' The focused line ID is read before the rows are cleared, so focus can return to the same
         ' line after rebinding.
         Dim focusedLineID = CurrentOutputLineID
@@ -420,14 +420,14 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
         End Try
     End Sub
 
-    Public Sub RefreshCostValues(outputs As IEnumerable(Of VelratoManufacturingBatchOutput))
+    Public Sub RefreshCostValues(outputs As IEnumerable(Of SilaManufacturingBatchOutput))
         ' ToDictionary throws on a duplicate OutputLineID and on a null argument. Rows with no
         ' matching output keep their old costs. Only cost fields are copied; quantity, unit and
         ' store stay as bound.
         Dim byID = outputs.ToDictionary(Function(line) line.OutputLineID)
 
         For Each row In _rows
-            Dim source As VelratoManufacturingBatchOutput = Nothing
+            Dim source As SilaManufacturingBatchOutput = Nothing
 
             If byID.TryGetValue(row.OutputLineID, source) Then
                 row.Output.DirectMaterialCost = source.DirectMaterialCost
@@ -631,7 +631,7 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
     Public Sub SetOptionalColumns(hasExpenses As Boolean, expiryEnabled As Boolean)
         _hasExpenses = hasExpenses
         _expiryEnabled = expiryEnabled
-        _view.Columns("OverheadPercent").Visible = _canViewCosts AndAlso hasExpenses AndAlso AllocationMode = VelratoInvoiceExpenseAllocationMode.ByPercentage
+        _view.Columns("OverheadPercent").Visible = _canViewCosts AndAlso hasExpenses AndAlso AllocationMode = SilaInvoiceExpenseAllocationMode.ByPercentage
         _view.Columns("ExpenseAllocated").Visible = _canViewCosts AndAlso hasExpenses
         _view.Columns("ExpiryText").Visible = expiryEnabled
         QueueFit(Me, EventArgs.Empty)
@@ -709,7 +709,7 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
                 column.OptionsColumn.AllowShowHide = _canViewCosts
                 column.Visible = _canViewCosts AndAlso
                                  (If(fieldName = "OverheadPercent",
-                                     _hasExpenses AndAlso AllocationMode = VelratoInvoiceExpenseAllocationMode.ByPercentage,
+                                     _hasExpenses AndAlso AllocationMode = SilaInvoiceExpenseAllocationMode.ByPercentage,
                                      If(fieldName = "ExpenseAllocated", _hasExpenses, True)))
             Next
 

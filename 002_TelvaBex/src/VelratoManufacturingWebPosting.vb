@@ -25,8 +25,8 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         tx As SqlTransaction,
         invoice As Long,
         sheet As Long,
-        outputs As IEnumerable(Of VelratoManufacturingBatchOutput),
-        mode As VelratoInvoiceExpenseAllocationMode,
+        outputs As IEnumerable(Of SilaManufacturingBatchOutput),
+        mode As SilaInvoiceExpenseAllocationMode,
         rawStore As Long,
         loadRecipes As Boolean) As VelratoManufacturingBatchDocument
         ' The permission check comes first, so a denied user gets UnauthorizedAccessException
@@ -52,8 +52,8 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         tx As SqlTransaction,
         invoice As Long,
         sheet As Long,
-        outputs As IEnumerable(Of VelratoManufacturingBatchOutput),
-        mode As VelratoInvoiceExpenseAllocationMode,
+        outputs As IEnumerable(Of SilaManufacturingBatchOutput),
+        mode As SilaInvoiceExpenseAllocationMode,
         expectedSnapshot As String) As VelratoManufacturingBatchDocument
         ' The anchor movement is read from the saved document inside the caller's transaction
         ' before the save starts. The delegate captures that value, not anything re-read during
@@ -80,7 +80,7 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         tx As SqlTransaction,
         invoice As Long,
         sheet As Long,
-        output As VelratoManufacturingBatchOutput,
+        output As SilaManufacturingBatchOutput,
         rawStore As Long,
         loadRecipe As Boolean,
         expectedSnapshot As String) As VelratoManufacturingBatchDocument
@@ -102,7 +102,7 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         tx As SqlTransaction,
         invoice As Long,
         sheet As Long,
-        output As VelratoManufacturingBatchOutput,
+        output As SilaManufacturingBatchOutput,
         rawStore As Long,
         expectedSnapshot As String,
         replaceManual As Boolean) As VelratoManufacturingBatchDocument
@@ -276,7 +276,7 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
     Friend Shared Function Save(
         con As SqlConnection,
         tx As SqlTransaction,
-        request As VelratoInvoicePostingRequest) As VelratoInvoicePostingResult
+        request As SilaInvoicePostingRequest) As VelratoInvoicePostingResult
         ' A null request is rejected before the permission lookup, because the operation name is
         ' derived from its fields.
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
@@ -315,7 +315,7 @@ Friend NotInheritable Class VelratoManufacturingWebPosting
         invoice As Long,
         sheet As Long,
         actorUserNo As Long,
-        baseCurrencyID As Long) As VelratoMarbleAccrualResult
+        baseCurrencyID As Long) As SilaMarbleAccrualResult
         ' Each marble call builds a new VelratoMarbleFactoryService from the connection string and
         ' actor, passing an empty Sub. The work itself still runs on the con and tx given to the
         ' method.

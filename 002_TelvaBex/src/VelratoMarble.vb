@@ -11,7 +11,7 @@ Public NotInheritable Class VelratoMarbleSketchRenderer
     ''' left and right are WidthOne and WidthTwo. Labels, then markup, then notes are drawn after
     ''' the edges, so they lie on top of them.
     ''' </summary>
-    Public Shared Function Draw(g As Graphics, bounds As RectangleF, lengthCm As Decimal, widthCm As Decimal, pieceCount As Decimal, edges As VelratoMarbleEdges, palette As VelratoMarbleSketchPalette, Optional hover As VelratoMarbleEdges = VelratoMarbleEdges.None, Optional markup As IVelratoMarbleSketchMarkup = Nothing, Optional markupJson As String = Nothing) As RectangleF
+    Public Shared Function Draw(g As Graphics, bounds As RectangleF, lengthCm As Decimal, widthCm As Decimal, pieceCount As Decimal, edges As SilaMarbleEdges, palette As VelratoMarbleSketchPalette, Optional hover As SilaMarbleEdges = SilaMarbleEdges.None, Optional markup As ISilaMarbleSketchMarkup = Nothing, Optional markupJson As String = Nothing) As RectangleF
         g.SmoothingMode = SmoothingMode.AntiAlias
         If Not palette.Background.IsEmpty Then
             Using bg = New SolidBrush(palette.Background)
@@ -22,10 +22,10 @@ Public NotInheritable Class VelratoMarbleSketchRenderer
         Using fill = New SolidBrush(palette.Fill)
             g.FillRectangle(fill, body)
         End Using
-        DrawEdge(g, palette, edges, hover, VelratoMarbleEdges.LengthOne, New PointF(body.Left, body.Top), New PointF(body.Right, body.Top))
-        DrawEdge(g, palette, edges, hover, VelratoMarbleEdges.LengthTwo, New PointF(body.Left, body.Bottom), New PointF(body.Right, body.Bottom))
-        DrawEdge(g, palette, edges, hover, VelratoMarbleEdges.WidthOne, New PointF(body.Left, body.Top), New PointF(body.Left, body.Bottom))
-        DrawEdge(g, palette, edges, hover, VelratoMarbleEdges.WidthTwo, New PointF(body.Right, body.Top), New PointF(body.Right, body.Bottom))
+        DrawEdge(g, palette, edges, hover, SilaMarbleEdges.LengthOne, New PointF(body.Left, body.Top), New PointF(body.Right, body.Top))
+        DrawEdge(g, palette, edges, hover, SilaMarbleEdges.LengthTwo, New PointF(body.Left, body.Bottom), New PointF(body.Right, body.Bottom))
+        DrawEdge(g, palette, edges, hover, SilaMarbleEdges.WidthOne, New PointF(body.Left, body.Top), New PointF(body.Left, body.Bottom))
+        DrawEdge(g, palette, edges, hover, SilaMarbleEdges.WidthTwo, New PointF(body.Right, body.Top), New PointF(body.Right, body.Bottom))
         If palette.ShowLabels AndAlso palette.LabelFont IsNot Nothing Then
             Using text = New SolidBrush(palette.Text), format = New StringFormat()
                 format.Alignment = StringAlignment.Center
@@ -104,21 +104,21 @@ Public NotInheritable Class VelratoMarbleSketchRenderer
         Return New RectangleF(bounds.Left + (bounds.Width - w) / 2.0F, bounds.Top + (bounds.Height - h) / 2.0F, w, h)
     End Function
 
-    Private Shared Sub DrawEdgeLabels(g As Graphics, body As RectangleF, edges As VelratoMarbleEdges, palette As VelratoMarbleSketchPalette)
+    Private Shared Sub DrawEdgeLabels(g As Graphics, body As RectangleF, edges As SilaMarbleEdges, palette As VelratoMarbleSketchPalette)
         Using edgeFont = New Font("Segoe UI", palette.EdgeLabelPixelSize, FontStyle.Regular, GraphicsUnit.Pixel), text = New SolidBrush(palette.Text), format = New StringFormat()
             format.Alignment = StringAlignment.Center
             format.LineAlignment = StringAlignment.Center
             format.FormatFlags = StringFormatFlags.DirectionRightToLeft
             Dim lengthLabelHeight = palette.EdgeLabelPixelSize * 1.2F
             Dim width = palette.EdgeLabelPixelSize * 1.6F
-            If (edges And VelratoMarbleEdges.LengthOne) <> 0 Then g.DrawString("ط", edgeFont, text, New RectangleF(body.Left, body.Top - 3.0F - lengthLabelHeight, body.Width, lengthLabelHeight), format)
-            If (edges And VelratoMarbleEdges.LengthTwo) <> 0 Then g.DrawString("ط", edgeFont, text, New RectangleF(body.Left, body.Bottom + 3.0F, body.Width, lengthLabelHeight), format)
-            If (edges And VelratoMarbleEdges.WidthOne) <> 0 Then g.DrawString("ع", edgeFont, text, New RectangleF(body.Left - 8.0F - width, body.Top, width, body.Height), format)
-            If (edges And VelratoMarbleEdges.WidthTwo) <> 0 Then g.DrawString("ع", edgeFont, text, New RectangleF(body.Right + 8.0F, body.Top, width, body.Height), format)
+            If (edges And SilaMarbleEdges.LengthOne) <> 0 Then g.DrawString("ط", edgeFont, text, New RectangleF(body.Left, body.Top - 3.0F - lengthLabelHeight, body.Width, lengthLabelHeight), format)
+            If (edges And SilaMarbleEdges.LengthTwo) <> 0 Then g.DrawString("ط", edgeFont, text, New RectangleF(body.Left, body.Bottom + 3.0F, body.Width, lengthLabelHeight), format)
+            If (edges And SilaMarbleEdges.WidthOne) <> 0 Then g.DrawString("ع", edgeFont, text, New RectangleF(body.Left - 8.0F - width, body.Top, width, body.Height), format)
+            If (edges And SilaMarbleEdges.WidthTwo) <> 0 Then g.DrawString("ع", edgeFont, text, New RectangleF(body.Right + 8.0F, body.Top, width, body.Height), format)
         End Using
     End Sub
 
-    Private Shared Sub DrawEdge(g As Graphics, palette As VelratoMarbleSketchPalette, edges As VelratoMarbleEdges, hover As VelratoMarbleEdges, edge As VelratoMarbleEdges, first As PointF, last As PointF)
+    Private Shared Sub DrawEdge(g As Graphics, palette As VelratoMarbleSketchPalette, edges As SilaMarbleEdges, hover As SilaMarbleEdges, edge As SilaMarbleEdges, first As PointF, last As PointF)
         ' Selection wins over hover; hover matches only a single edge value by equality.
         Dim selected = (edges And edge) = edge
         Dim lineColor = If(selected, palette.Selected, If(hover = edge, palette.Hover, palette.Line))
@@ -129,14 +129,14 @@ Public NotInheritable Class VelratoMarbleSketchRenderer
         End Using
     End Sub
 
-    Public Shared Function RenderPng(widthPx As Integer, heightPx As Integer, lengthCm As Decimal, widthCm As Decimal, pieceCount As Decimal, edges As VelratoMarbleEdges, Optional markup As IVelratoMarbleSketchMarkup = Nothing, Optional markupJson As String = Nothing) As Byte()
+    Public Shared Function RenderPng(widthPx As Integer, heightPx As Integer, lengthCm As Decimal, widthCm As Decimal, pieceCount As Decimal, edges As SilaMarbleEdges, Optional markup As ISilaMarbleSketchMarkup = Nothing, Optional markupJson As String = Nothing) As Byte()
         ' Each side is at least 20 px. At 96 DPI, point-sized fonts get a fixed pixel size. The
         ' transparent clear stays in the PNG unless the print palette fills the background.
         Using canvas = New Bitmap(Math.Max(20, widthPx), Math.Max(20, heightPx), Imaging.PixelFormat.Format32bppArgb)
             canvas.SetResolution(96.0F, 96.0F)
             Using g = Graphics.FromImage(canvas)
                 g.Clear(Color.Transparent)
-                Draw(g, New RectangleF(0.0F, 0.0F, canvas.Width, canvas.Height), lengthCm, widthCm, pieceCount, edges, VelratoMarbleSketchPalette.ForPrint(), VelratoMarbleEdges.None, markup, markupJson)
+                Draw(g, New RectangleF(0.0F, 0.0F, canvas.Width, canvas.Height), lengthCm, widthCm, pieceCount, edges, VelratoMarbleSketchPalette.ForPrint(), SilaMarbleEdges.None, markup, markupJson)
             End Using
             Using output = New MemoryStream()
                 canvas.Save(output, Imaging.ImageFormat.Png)
@@ -178,18 +178,18 @@ Public NotInheritable Class VelratoMarbleMath
         Return New Decimal() {Math.Max(length, 0D) * 100D, Math.Max(width, 0D) * 100D}
     End Function
 
-    Public Shared Function EdgeLength(lengthCm As Decimal, widthCm As Decimal, count As Decimal, edges As VelratoMarbleEdges) As Decimal
+    Public Shared Function EdgeLength(lengthCm As Decimal, widthCm As Decimal, count As Decimal, edges As SilaMarbleEdges) As Decimal
         ValidateDimensions(lengthCm, widthCm, count)
         ' Bits outside the four edges are rejected.
-        If (edges And Not (VelratoMarbleEdges.LengthOne Or VelratoMarbleEdges.LengthTwo Or VelratoMarbleEdges.WidthOne Or VelratoMarbleEdges.WidthTwo)) <> VelratoMarbleEdges.None Then Throw New ArgumentOutOfRangeException(NameOf(edges))
-        Dim lengthCount = If((edges And VelratoMarbleEdges.LengthOne) <> VelratoMarbleEdges.None, 1D, 0D) + If((edges And VelratoMarbleEdges.LengthTwo) <> VelratoMarbleEdges.None, 1D, 0D)
-        Dim widthCount = If((edges And VelratoMarbleEdges.WidthOne) <> VelratoMarbleEdges.None, 1D, 0D) + If((edges And VelratoMarbleEdges.WidthTwo) <> VelratoMarbleEdges.None, 1D, 0D)
+        If (edges And Not (SilaMarbleEdges.LengthOne Or SilaMarbleEdges.LengthTwo Or SilaMarbleEdges.WidthOne Or SilaMarbleEdges.WidthTwo)) <> SilaMarbleEdges.None Then Throw New ArgumentOutOfRangeException(NameOf(edges))
+        Dim lengthCount = If((edges And SilaMarbleEdges.LengthOne) <> SilaMarbleEdges.None, 1D, 0D) + If((edges And SilaMarbleEdges.LengthTwo) <> SilaMarbleEdges.None, 1D, 0D)
+        Dim widthCount = If((edges And SilaMarbleEdges.WidthOne) <> SilaMarbleEdges.None, 1D, 0D) + If((edges And SilaMarbleEdges.WidthTwo) <> SilaMarbleEdges.None, 1D, 0D)
         ' Each selected side counts once per piece, converted from cm to metres. Example: 200 x 60
         ' with LengthOne and both widths, 3 pieces: (200 + 120) x 3 / 100 = 9.6 m.
         Return (lengthCm * lengthCount + widthCm * widthCount) * count / 100D
     End Function
 
-    Public Shared Function Quantity(unit As VelratoMarbleUnit, group As VelratoMarbleGroupDraft, edges As VelratoMarbleEdges, Optional manual As Decimal? = Nothing) As Decimal
+    Public Shared Function Quantity(unit As VelratoMarbleUnit, group As VelratoMarbleGroupDraft, edges As SilaMarbleEdges, Optional manual As Decimal? = Nothing) As Decimal
         If group Is Nothing Then Throw New ArgumentNullException(NameOf(group))
         If Not [Enum].IsDefined(GetType(VelratoMarbleUnit), unit) Then Throw New ArgumentOutOfRangeException(NameOf(unit))
         ' A manual quantity overrides the unit and skips its dimension checks.
@@ -208,13 +208,13 @@ Public NotInheritable Class VelratoMarbleMath
         End Select
     End Function
 
-    Public Shared Function CalculateWage(kind As VelratoMarbleRateKind, rate As Decimal, quantity As Decimal, netServiceAmount As Decimal) As Decimal
+    Public Shared Function CalculateWage(kind As SilaMarbleRateKind, rate As Decimal, quantity As Decimal, netServiceAmount As Decimal) As Decimal
         ' Either negative input is reported as rate. Percent ignores quantity: 12.5% of 800 is
         ' 100.
         If rate < 0D OrElse quantity < 0D Then Throw New ArgumentOutOfRangeException(NameOf(rate))
         Select Case kind
-            Case VelratoMarbleRateKind.Value : Return Decimal.Round(quantity * rate, 4, MidpointRounding.AwayFromZero)
-            Case VelratoMarbleRateKind.Percent : Return Decimal.Round(netServiceAmount * rate / 100D, 4, MidpointRounding.AwayFromZero)
+            Case SilaMarbleRateKind.Value : Return Decimal.Round(quantity * rate, 4, MidpointRounding.AwayFromZero)
+            Case SilaMarbleRateKind.Percent : Return Decimal.Round(netServiceAmount * rate / 100D, 4, MidpointRounding.AwayFromZero)
             Case Else : Throw New ArgumentOutOfRangeException(NameOf(kind))
         End Select
     End Function
@@ -233,21 +233,21 @@ Public NotInheritable Class VelratoMarbleMath
                 If (CInt(operation.SalesUnit) = CInt(VelratoMarbleUnit.LinearMeter) OrElse operation.SalesUnit = VelratoMarbleUnit.SquareMeter) AndAlso Not operation.ManualSalesQuantity.HasValue Then
                     Throw New ArgumentException("أدخل كمية يدوية للمصنعية «" & operation.ServiceName & "»؛ لا يوجد مقاس.")
                 End If
-                If CInt(operation.WageKind) = CInt(VelratoMarbleRateKind.Value) AndAlso operation.WageRate > 0D AndAlso (CInt(operation.WageUnit) = CInt(VelratoMarbleUnit.LinearMeter) OrElse operation.WageUnit = VelratoMarbleUnit.SquareMeter) AndAlso Not operation.ManualWageQuantity.HasValue Then
+                If CInt(operation.WageKind) = CInt(SilaMarbleRateKind.Value) AndAlso operation.WageRate > 0D AndAlso (CInt(operation.WageUnit) = CInt(VelratoMarbleUnit.LinearMeter) OrElse operation.WageUnit = VelratoMarbleUnit.SquareMeter) AndAlso Not operation.ManualWageQuantity.HasValue Then
                     Throw New ArgumentException("أدخل كمية أجر يدوية للمصنعية «" & operation.ServiceName & "»؛ لا يوجد مقاس.")
                 End If
             Next
-        ElseIf group.MaterialLineID.HasValue OrElse group.Operations.Any(Function(operation) Not operation.ManualSalesQuantity.HasValue AndAlso (CInt(operation.SalesUnit) = CInt(VelratoMarbleUnit.LinearMeter) OrElse operation.SalesUnit = VelratoMarbleUnit.SquareMeter) OrElse (CInt(operation.WageKind) = CInt(VelratoMarbleRateKind.Value) AndAlso operation.WageRate > 0D AndAlso Not operation.ManualWageQuantity.HasValue AndAlso (CInt(operation.WageUnit) = CInt(VelratoMarbleUnit.LinearMeter) OrElse operation.WageUnit = VelratoMarbleUnit.SquareMeter))) Then
+        ElseIf group.MaterialLineID.HasValue OrElse group.Operations.Any(Function(operation) Not operation.ManualSalesQuantity.HasValue AndAlso (CInt(operation.SalesUnit) = CInt(VelratoMarbleUnit.LinearMeter) OrElse operation.SalesUnit = VelratoMarbleUnit.SquareMeter) OrElse (CInt(operation.WageKind) = CInt(SilaMarbleRateKind.Value) AndAlso operation.WageRate > 0D AndAlso Not operation.ManualWageQuantity.HasValue AndAlso (CInt(operation.WageUnit) = CInt(VelratoMarbleUnit.LinearMeter) OrElse operation.WageUnit = VelratoMarbleUnit.SquareMeter))) Then
             ValidateDimensions(group.LengthCm, group.WidthCm, group.PieceCount)
         End If
     End Sub
 
-    Public Shared Function ParseRate(text As String, ByRef kind As VelratoMarbleRateKind, ByRef rate As Decimal) As Boolean
+    Public Shared Function ParseRate(text As String, ByRef kind As SilaMarbleRateKind, ByRef rate As Decimal) As Boolean
         Dim value = If(text, "").Trim().Replace(ChrW(1642), "%")
         ' kind is written before any check, so the ByRef outputs change even when False is
         ' returned. Only a single trailing percent sign is accepted, and the Arabic percent sign
         ' counts as one.
-        kind = If(value.EndsWith("%", StringComparison.Ordinal), VelratoMarbleRateKind.Percent, VelratoMarbleRateKind.Value)
+        kind = If(value.EndsWith("%", StringComparison.Ordinal), SilaMarbleRateKind.Percent, SilaMarbleRateKind.Value)
         If value.Contains("%") AndAlso (Not value.EndsWith("%", StringComparison.Ordinal) OrElse value.IndexOf("%"c) <> value.LastIndexOf("%"c)) Then Return False
         value = value.Replace("%", "").Trim()
         ' Current culture is tried first, and invariant only if that fails. Negative rates and
@@ -255,9 +255,9 @@ Public NotInheritable Class VelratoMarbleMath
         Return (Decimal.TryParse(value, NumberStyles.Number, CultureInfo.CurrentCulture, rate) OrElse Decimal.TryParse(value, NumberStyles.Number, CultureInfo.InvariantCulture, rate)) AndAlso rate >= 0D
     End Function
 
-    Public Shared Function RateText(kind As VelratoMarbleRateKind, rate As Decimal) As String
+    Public Shared Function RateText(kind As SilaMarbleRateKind, rate As Decimal) As String
         ' Uses current culture, matching ParseRate's first attempt, with up to four decimals.
-        Return rate.ToString("0.####", CultureInfo.CurrentCulture) & If(kind = VelratoMarbleRateKind.Percent, "%", "")
+        Return rate.ToString("0.####", CultureInfo.CurrentCulture) & If(kind = SilaMarbleRateKind.Percent, "%", "")
     End Function
 
     Public Shared Function UnitName(unit As VelratoMarbleUnit) As String
@@ -270,13 +270,13 @@ Public NotInheritable Class VelratoMarbleMath
         End Select
     End Function
 
-    Public Shared Function EdgeText(edges As VelratoMarbleEdges) As String
+    Public Shared Function EdgeText(edges As SilaMarbleEdges) As String
         Return EdgeCodes(edges)
     End Function
 
-    Public Shared Function EdgeCodes(edges As VelratoMarbleEdges) As String
-        Dim lengthCount = If((edges And VelratoMarbleEdges.LengthOne) <> 0, 1, 0) + If((edges And VelratoMarbleEdges.LengthTwo) <> 0, 1, 0)
-        Dim widthCount = If((edges And VelratoMarbleEdges.WidthOne) <> 0, 1, 0) + If((edges And VelratoMarbleEdges.WidthTwo) <> 0, 1, 0)
+    Public Shared Function EdgeCodes(edges As SilaMarbleEdges) As String
+        Dim lengthCount = If((edges And SilaMarbleEdges.LengthOne) <> 0, 1, 0) + If((edges And SilaMarbleEdges.LengthTwo) <> 0, 1, 0)
+        Dim widthCount = If((edges And SilaMarbleEdges.WidthOne) <> 0, 1, 0) + If((edges And SilaMarbleEdges.WidthTwo) <> 0, 1, 0)
         Dim parts = New List(Of String)()
         If lengthCount > 0 Then parts.Add(lengthCount.ToString(CultureInfo.InvariantCulture) & "-ط")
         If widthCount > 0 Then parts.Add(widthCount.ToString(CultureInfo.InvariantCulture) & "-ع")
@@ -284,7 +284,7 @@ Public NotInheritable Class VelratoMarbleMath
         Return String.Join("، ", parts)
     End Function
 
-    Public Shared Function AllocateDiscount(lines As IEnumerable(Of VelratoMarbleDiscountInput), headerBaseDiscount As Decimal) As Dictionary(Of Long, Decimal)
+    Public Shared Function AllocateDiscount(lines As IEnumerable(Of SilaMarbleDiscountInput), headerBaseDiscount As Decimal) As Dictionary(Of Long, Decimal)
         If lines Is Nothing Then Throw New ArgumentNullException(NameOf(lines))
         Dim list = lines.ToList()
         Dim allocations = New Dictionary(Of Long, Decimal)()
@@ -325,7 +325,7 @@ Public NotInheritable Class VelratoMarbleMath
         End If
     End Sub
 
-    Public Shared Function CalculateWageAmounts(kind As VelratoMarbleRateKind, rate As Decimal, quantity As Decimal, netServiceCurrency As Decimal, exchangeRate As Decimal, Optional documentSign As Decimal = 1D) As VelratoMarbleWageAmount
+    Public Shared Function CalculateWageAmounts(kind As SilaMarbleRateKind, rate As Decimal, quantity As Decimal, netServiceCurrency As Decimal, exchangeRate As Decimal, Optional documentSign As Decimal = 1D) As SilaMarbleWageAmount
         If exchangeRate <= 0D OrElse (documentSign <> 1D AndAlso documentSign <> -1D) Then Throw New ArgumentException("سعر الصرف أو اتجاه الاستحقاق غير صالح.")
         Dim currency As Decimal
         Select Case kind
@@ -333,10 +333,10 @@ Public NotInheritable Class VelratoMarbleMath
             ' BaseAmount is rebuilt from that rounded figure. Example: 3 x 10 at exchange rate 7
             ' gives 4.2857 and a base of 29.9999. Percent wages take no documentSign; their sign
             ' comes from netServiceCurrency.
-            Case VelratoMarbleRateKind.Value : currency = Decimal.Round(CalculateWage(kind, rate, quantity, 0D) * documentSign / exchangeRate, 4, MidpointRounding.AwayFromZero)
-            Case VelratoMarbleRateKind.Percent : currency = CalculateWage(kind, rate, quantity, netServiceCurrency)
+            Case SilaMarbleRateKind.Value : currency = Decimal.Round(CalculateWage(kind, rate, quantity, 0D) * documentSign / exchangeRate, 4, MidpointRounding.AwayFromZero)
+            Case SilaMarbleRateKind.Percent : currency = CalculateWage(kind, rate, quantity, netServiceCurrency)
             Case Else : Throw New ArgumentOutOfRangeException(NameOf(kind))
         End Select
-        Return New VelratoMarbleWageAmount With {.CurrencyAmount = currency, .BaseAmount = Decimal.Round(currency * exchangeRate, 4, MidpointRounding.AwayFromZero)}
+        Return New SilaMarbleWageAmount With {.CurrencyAmount = currency, .BaseAmount = Decimal.Round(currency * exchangeRate, 4, MidpointRounding.AwayFromZero)}
     End Function
 End Class

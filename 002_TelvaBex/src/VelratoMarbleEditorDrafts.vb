@@ -66,13 +66,13 @@ Public NotInheritable Class VelratoMarbleCutWageDraft
     Public Property ItemNisbaID As Long?
     Public Property TechnicianTreeID As Long
     Public Property TechnicianName As String = ""
-    Public Property WageKind As VelratoMarbleRateKind = VelratoMarbleRateKind.Value
+    Public Property WageKind As SilaMarbleRateKind = SilaMarbleRateKind.Value
     Public Property WageRate As Decimal
     ''' <summary>
     ''' The cutting wage defaults to square meters, while operations default to linear meters.
     ''' </summary>
     Public Property WageUnit As VelratoMarbleUnit = VelratoMarbleUnit.SquareMeter
-    Public Property Edges As VelratoMarbleEdges = VelratoMarbleEdges.None
+    Public Property Edges As SilaMarbleEdges = SilaMarbleEdges.None
     Public Property ManualQuantity As Decimal?
     Public Property IsManualCut As Boolean
 End Class
@@ -82,10 +82,10 @@ Public NotInheritable Class VelratoMarbleCutWageOption
     Public Property ItemNisbaID As Long
     Public Property TechnicianTreeID As Long
     Public Property TechnicianName As String = ""
-    Public Property WageKind As VelratoMarbleRateKind = VelratoMarbleRateKind.Value
+    Public Property WageKind As SilaMarbleRateKind = SilaMarbleRateKind.Value
     Public Property WageRate As Decimal
     Public Property WageUnit As VelratoMarbleUnit = VelratoMarbleUnit.SquareMeter
-    Public Property DefaultEdges As VelratoMarbleEdges = VelratoMarbleEdges.None
+    Public Property DefaultEdges As SilaMarbleEdges = SilaMarbleEdges.None
 End Class
 
 ''' <summary>One priced service operation in a marble group.</summary>
@@ -99,7 +99,7 @@ Public NotInheritable Class VelratoMarbleOperationDraft
     Public Property ServiceItemID As Long
     Public Property ServiceName As String = ""
     Public Property SalesUnit As VelratoMarbleUnit = VelratoMarbleUnit.LinearMeter
-    Public Property Edges As VelratoMarbleEdges = VelratoMarbleEdges.None
+    Public Property Edges As SilaMarbleEdges = SilaMarbleEdges.None
     Public Property ManualSalesQuantity As Decimal?
     Public Property SellingPrice As Decimal
     Public Property TechnicianTreeID As Long
@@ -109,7 +109,7 @@ Public NotInheritable Class VelratoMarbleOperationDraft
     ''' paid in another.
     ''' </summary>
     Public Property WageUnit As VelratoMarbleUnit = VelratoMarbleUnit.LinearMeter
-    Public Property WageKind As VelratoMarbleRateKind = VelratoMarbleRateKind.Value
+    Public Property WageKind As SilaMarbleRateKind = SilaMarbleRateKind.Value
     Public Property WageRate As Decimal
     ''' <summary>
     ''' This is kept apart from ManualSalesQuantity, so the sold quantity and the paid quantity
@@ -149,7 +149,7 @@ Public NotInheritable Class VelratoMarbleTechnicianRate
     Public Property TechnicianTreeID As Long
     Public Property TechnicianName As String = ""
     Public Property WageUnit As VelratoMarbleUnit = VelratoMarbleUnit.LinearMeter
-    Public Property WageKind As VelratoMarbleRateKind = VelratoMarbleRateKind.Value
+    Public Property WageKind As SilaMarbleRateKind = SilaMarbleRateKind.Value
     Public Property WageRate As Decimal
     Public Property Enabled As Boolean = True
 End Class
@@ -168,7 +168,7 @@ Public NotInheritable Class VelratoMarbleCatalogChange
     ''' <summary>
     ''' If a change is built without setting Outcome, it reports Saved.
     ''' </summary>
-    Public Property Outcome As VelratoMarbleCatalogOutcome = VelratoMarbleCatalogOutcome.Saved
+    Public Property Outcome As SilaMarbleCatalogOutcome = SilaMarbleCatalogOutcome.Saved
     Public Property PriceWritten As Boolean
     Public Property Service As VelratoMarbleServiceDefinition
     Public Property TechnicianRates As New List(Of VelratoMarbleTechnicianRate)()

@@ -257,7 +257,7 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
                                   "WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber")
             If tracking Is Nothing OrElse tracking Is DBNull.Value OrElse Not Convert.ToBoolean(tracking, CultureInfo.InvariantCulture) Then Return result
             For Each row As DataRow In ReadCutRules(con, Nothing, materialItemID).Rows
-                Dim kind As VelratoMarbleRateKind
+                Dim kind As SilaMarbleRateKind
                 Dim rate As Decimal
                 If VelratoMarbleMath.ParseRate(T(row, "ItemNisbaQema"), kind, rate) AndAlso rate > 0D Then
                     result.Add(New VelratoMarbleCutWageOption With {
@@ -284,9 +284,9 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
         Return CType(Convert.ToInt32(N(row, column)), VelratoMarbleUnit)
     End Function
 
-    Private Shared Function EdgesColumn(row As DataRow, column As String) As VelratoMarbleEdges
-        If Not row.Table.Columns.Contains(column) OrElse row.IsNull(column) Then Return VelratoMarbleEdges.None
-        Return CType(Convert.ToInt32(N(row, column)), VelratoMarbleEdges)
+    Private Shared Function EdgesColumn(row As DataRow, column As String) As SilaMarbleEdges
+        If Not row.Table.Columns.Contains(column) OrElse row.IsNull(column) Then Return SilaMarbleEdges.None
+        Return CType(Convert.ToInt32(N(row, column)), SilaMarbleEdges)
     End Function
 
     Private Shared Function ReadCutRules(con As SqlConnection, tx As SqlTransaction, itemID As Long) As DataTable
@@ -341,7 +341,7 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
                 .ItemNisbaID = If(rows.Rows(0).IsNull("ItemNisbaID"), CType(Nothing, Long?), L(rows.Rows(0), "ItemNisbaID")),
                 .TechnicianTreeID = L(rows.Rows(0), "TechnicianTreeID"),
                 .TechnicianName = T(rows.Rows(0), "TechnicianName"),
-                .WageKind = CType(Convert.ToInt32(N(rows.Rows(0), "WageKind")), VelratoMarbleRateKind),
+                .WageKind = CType(Convert.ToInt32(N(rows.Rows(0), "WageKind")), SilaMarbleRateKind),
                 .WageRate = N(rows.Rows(0), "WageRate"),
                 .IsManualCut = hasCut}
             If CutUnitSchemaReady(con, Nothing) Then
@@ -393,7 +393,7 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
             ' Looks for the technician's rule with the same kind, rate and unit. When a rule ID is
             ' already chosen, only that rule can match.
             For Each candidate As DataRow In ReadCutRules(con, tx, materialItem).Rows
-                Dim kind As VelratoMarbleRateKind
+                Dim kind As SilaMarbleRateKind
                 Dim rate As Decimal
                 If L(candidate, "TreeID") = cut.TechnicianTreeID AndAlso
                    VelratoMarbleMath.ParseRate(T(candidate, "ItemNisbaQema"), kind, rate) AndAlso
@@ -407,9 +407,9 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
             ' With no exact rule, the technician's first rule with a positive rate replaces the
             ' draft's kind, rate and unit.
             If Not exactRule Then
-                Dim fallback As DataRow = Nothing : Dim fallbackKind As VelratoMarbleRateKind : Dim fallbackRate As Decimal
+                Dim fallback As DataRow = Nothing : Dim fallbackKind As SilaMarbleRateKind : Dim fallbackRate As Decimal
                 For Each candidate As DataRow In ReadCutRules(con, tx, materialItem).Rows
-                    Dim kind As VelratoMarbleRateKind
+                    Dim kind As SilaMarbleRateKind
                     Dim rate As Decimal
                     If L(candidate, "TreeID") = cut.TechnicianTreeID AndAlso
                        VelratoMarbleMath.ParseRate(T(candidate, "ItemNisbaQema"), kind, rate) AndAlso rate > 0D Then

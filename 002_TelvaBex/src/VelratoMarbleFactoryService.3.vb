@@ -96,7 +96,7 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
                     .Category = If(cutWageReady AndAlso Not row.IsNull("Category"), T(row, "Category"), "")}
                 Return New VelratoMarbleCatalogChange With {
                     .Version = L(row, "Version"),
-                    .Outcome = VelratoMarbleCatalogOutcome.Saved,
+                    .Outcome = SilaMarbleCatalogOutcome.Saved,
                     .PriceWritten = writePrice,
                     .Service = savedService}
             End Using
@@ -157,7 +157,7 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
                     .Enabled = rate.Enabled}
                 Dim change As New VelratoMarbleCatalogChange With {
                     .Version = L(batchTable.Rows(0), "Version"),
-                    .Outcome = VelratoMarbleCatalogOutcome.Saved}
+                    .Outcome = SilaMarbleCatalogOutcome.Saved}
                 change.TechnicianRates.Add(savedRate)
                 Return change
             End Using
@@ -196,8 +196,8 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
                 Return New VelratoMarbleCatalogChange With {
                     .Version = L(batchTable.Rows(0), "Version"),
                     .Outcome = If(N(batchTable.Rows(0), "Done") > 0D,
-                                  VelratoMarbleCatalogOutcome.Saved,
-                                  VelratoMarbleCatalogOutcome.NothingChanged)}
+                                  SilaMarbleCatalogOutcome.Saved,
+                                  SilaMarbleCatalogOutcome.NothingChanged)}
             End Using
         End Using
     End Function
@@ -236,7 +236,7 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
                 ' must match the enum member values.
                 Return New VelratoMarbleCatalogChange With {
                     .Version = L(batchTable.Rows(0), "Version"),
-                    .Outcome = CType(Convert.ToInt32(N(batchTable.Rows(0), "Outcome")), VelratoMarbleCatalogOutcome)}
+                    .Outcome = CType(Convert.ToInt32(N(batchTable.Rows(0), "Outcome")), SilaMarbleCatalogOutcome)}
             End Using
         End Using
     End Function
@@ -287,19 +287,19 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
                 transaction.Commit()
 
                 ' NothingChanged stays unless some row names a technician.
-                Dim result As New VelratoMarbleCatalogChange With {.Outcome = VelratoMarbleCatalogOutcome.NothingChanged}
+                Dim result As New VelratoMarbleCatalogChange With {.Outcome = SilaMarbleCatalogOutcome.NothingChanged}
                 For Each row As DataRow In batchTable.Rows
                     ' Every row carries the same version, so overwriting it on each pass is
                     ' harmless.
                     result.Version = L(row, "Version")
                     If Not row.IsNull("TechnicianTreeID") Then
-                        result.Outcome = VelratoMarbleCatalogOutcome.Saved
+                        result.Outcome = SilaMarbleCatalogOutcome.Saved
                         result.TechnicianRates.Add(New VelratoMarbleTechnicianRate With {
                                                    .ServiceItemID = toServiceItemID,
                                                    .TechnicianTreeID = L(row, "TechnicianTreeID"),
                                                    .TechnicianName = T(row, "TechnicianName"),
                                                    .WageUnit = CType(Convert.ToInt32(N(row, "WageUnit")), VelratoMarbleUnit),
-                                                   .WageKind = CType(Convert.ToInt32(N(row, "WageKind")), VelratoMarbleRateKind),
+                                                   .WageKind = CType(Convert.ToInt32(N(row, "WageKind")), SilaMarbleRateKind),
                                                    .WageRate = N(row, "WageRate"),
                                                    .Enabled = B(row, "Enabled")})
                     End If

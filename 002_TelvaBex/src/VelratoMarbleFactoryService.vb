@@ -58,11 +58,11 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
         If Not order.SequenceEqual(displayedOriginalLines) Then VelratoDocumentLineOrder.ApplyWithin(con, tx, True, draft.SheetID, draft.FatoraID, order)
     End Sub
 
-    Public Function CloneInvoiceDetails(ByVal sourceInvoice As Long, ByVal sourceSheet As Long, ByVal targetInvoice As Long, ByVal targetSheet As Long, ByVal lineMap As IDictionary(Of Long, Long), Optional ByVal beforeCommit As Action = Nothing) As VelratoMarbleCloneResult
+    Public Function CloneInvoiceDetails(ByVal sourceInvoice As Long, ByVal sourceSheet As Long, ByVal targetInvoice As Long, ByVal targetSheet As Long, ByVal lineMap As IDictionary(Of Long, Long), Optional ByVal beforeCommit As Action = Nothing) As SilaMarbleCloneResult
         If sourceInvoice <= 0 OrElse sourceSheet <= 0 OrElse targetInvoice <= 0 OrElse targetSheet <= 0 Then Throw New ArgumentException("هوية الفاتورة غير صحيحة.")
         Using con As SqlConnection = OpenConnection()
             Using tx As SqlTransaction = con.BeginTransaction(IsolationLevel.Serializable)
-                Dim cloneResult As VelratoMarbleCloneResult = CloneInvoiceDetails(con, tx, sourceInvoice, sourceSheet, targetInvoice, targetSheet, lineMap)
+                Dim cloneResult As SilaMarbleCloneResult = CloneInvoiceDetails(con, tx, sourceInvoice, sourceSheet, targetInvoice, targetSheet, lineMap)
                 ' This runs inside the open serializable transaction. If it or AssertContext
                 ' throws, the transaction is disposed uncommitted and the cloned lines roll back.
                 If beforeCommit IsNot Nothing Then beforeCommit()

@@ -28,12 +28,12 @@ Public Class VelratoMarbleSketchCanvas
     Private _length As Decimal
     Private _width As Decimal
     Private _pieceCount As Decimal = 1
-    Private _edges As VelratoMarbleEdges
+    Private _edges As SilaMarbleEdges
     Private _markup As New VelratoMarbleSketchMarkup
     Private _initialJson As String
 
     ' ─────────────────────────────────── تحرير
-    Private _tool As VelratoMarbleSketchTool = VelratoMarbleSketchTool.SelectShape
+    Private _tool As SilaMarbleSketchTool = SilaMarbleSketchTool.SelectShape
     Private _selected As Integer = -1
     Private _readOnly As Boolean
     Private _ink As Color = Color.Empty ' فارغ = لون التحذير في الثيم
@@ -114,17 +114,17 @@ Public Class VelratoMarbleSketchCanvas
 
     <Browsable(False)>
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
-    Public Property Tool As VelratoMarbleSketchTool
+    Public Property Tool As SilaMarbleSketchTool
         Get
             Return _tool
         End Get
-        Set(ByVal Value As VelratoMarbleSketchTool)
+        Set(ByVal Value As SilaMarbleSketchTool)
             If _tool = Value Then Return
             ' A half-drawn shape from the previous tool is dropped so that it cannot be
             ' completed as the new tool's kind.
             CancelPending()
             _tool = Value
-            Cursor = If(Value = VelratoMarbleSketchTool.SelectShape, Cursors.Default, Cursors.Cross)
+            Cursor = If(Value = SilaMarbleSketchTool.SelectShape, Cursors.Default, Cursors.Cross)
             Invalidate()
             RaiseEvent ToolChanged(Me, EventArgs.Empty)
             RaiseStatus(ToolHint(Value))
@@ -240,7 +240,7 @@ Public Class VelratoMarbleSketchCanvas
     Public Sub Configure(ByVal lengthCm As Decimal,
                          ByVal widthCm As Decimal,
                          ByVal pieceCount As Decimal,
-                         ByVal edges As VelratoMarbleEdges,
+                         ByVal edges As SilaMarbleEdges,
                          ByVal markupJson As String)
         _length = lengthCm
         _width = widthCm
@@ -721,14 +721,14 @@ Public Class VelratoMarbleSketchCanvas
         If _length <= 0 OrElse _width <= 0 Then Return
         If _readOnly OrElse _markup.IsNewerVersion Then
             ' في وضع القراءة أو الإصدار الأحدث: التحديد فقط.
-            If _tool = VelratoMarbleSketchTool.SelectShape Then
+            If _tool = SilaMarbleSketchTool.SelectShape Then
                 ' Read-only and newer-version markup allow selection only, never dragging.
                 SelectedIndex = HitIndex(px)
             End If
             Return
         End If
         Select Case _tool
-            Case VelratoMarbleSketchTool.SelectShape
+            Case SilaMarbleSketchTool.SelectShape
                 Dim hit As Integer = HitIndex(px)
                 ' Clicking empty space gives -1 here, which clears the selection through the
                 ' setter.
@@ -737,8 +737,8 @@ Public Class VelratoMarbleSketchCanvas
                     _dragging = True : _dragUndoPushed = False : _dragLastCm = ToCm(px)
                 End If
                 ' النقر في الفراغ يلغي التحديد.
-            Case VelratoMarbleSketchTool.Line, VelratoMarbleSketchTool.Dimension,
-                 VelratoMarbleSketchTool.Rectangle, VelratoMarbleSketchTool.Ellipse
+            Case SilaMarbleSketchTool.Line, SilaMarbleSketchTool.Dimension,
+                 SilaMarbleSketchTool.Rectangle, SilaMarbleSketchTool.Ellipse
                 Dim r As SnapResult = SnapAt(px)
                 If r Is Nothing Then
                     RaiseStatus("انقر داخل القطعة أو على حافتها.") : Return
@@ -754,7 +754,7 @@ Public Class VelratoMarbleSketchCanvas
                 Else
                     CompleteShape(r.Cm)
                 End If
-            Case VelratoMarbleSketchTool.Text
+            Case SilaMarbleSketchTool.Text
                 Dim r As SnapResult = SnapAt(px)
                 If r Is Nothing Then
                     RaiseStatus("انقر داخل القطعة.") : Return
@@ -770,9 +770,9 @@ Public Class VelratoMarbleSketchCanvas
                 ' something is typed.
                 _markup.Shapes.Add(New VelratoMarbleSketchShape With {.Kind = "text", .A = PointOf(r.Cm), .Text = ""})
                 AfterAdd(_markup.Shapes.Count - 1)
-            Case VelratoMarbleSketchTool.Corner
+            Case SilaMarbleSketchTool.Corner
                 ToggleCorner(px)
-            Case VelratoMarbleSketchTool.FreeDraw
+            Case SilaMarbleSketchTool.FreeDraw
                 ' This uses the same 14 px margin as snapping, so a stroke may start on the
                 ' edge.
                 If Not RectangleF.Inflate(BodyRect(), 14, 14).Contains(px) Then
@@ -848,9 +848,9 @@ Public Class VelratoMarbleSketchCanvas
             Return
         End If
         ' المعاينة
-        If _tool = VelratoMarbleSketchTool.SelectShape OrElse _tool = VelratoMarbleSketchTool.Corner Then
+        If _tool = SilaMarbleSketchTool.SelectShape OrElse _tool = SilaMarbleSketchTool.Corner Then
             ' لا معاينة هنا؛ فقط تغيير المؤشر فوق الملاحظات القابلة للسحب.
-            If _tool = VelratoMarbleSketchTool.SelectShape Then
+            If _tool = SilaMarbleSketchTool.SelectShape Then
                 Dim hit As Integer = HitIndex(px)
                 Cursor = If(hit >= 0, Cursors.SizeAll, Cursors.Default)
             End If
@@ -863,7 +863,7 @@ Public Class VelratoMarbleSketchCanvas
             Dim pt As PointF = snap.Cm
             ' The preview is straightened the same way as the final shape, so what is shown is
             ' what gets added.
-            If _pending AndAlso (_tool = VelratoMarbleSketchTool.Line OrElse _tool = VelratoMarbleSketchTool.Dimension) Then
+            If _pending AndAlso (_tool = SilaMarbleSketchTool.Line OrElse _tool = SilaMarbleSketchTool.Dimension) Then
                 pt = Straighten(_pendingCm, pt)
             End If
             _hoverCm = pt : _hoverValid = True
@@ -879,7 +879,7 @@ Public Class VelratoMarbleSketchCanvas
             ' أضف نقطة الرفع إن ابتعدت عن آخر نقطة مسجلة.
             If Distance(px, _freeLastPx) >= 1 Then _freePoints.Add(FreeCm(px))
             FinishFreeDrawing()
-        ElseIf _pending AndAlso Distance(px, _pendingDownPx) > SnapPx AndAlso _tool <> VelratoMarbleSketchTool.SelectShape Then
+        ElseIf _pending AndAlso Distance(px, _pendingDownPx) > SnapPx AndAlso _tool <> SilaMarbleSketchTool.SelectShape Then
             ' السحب بعد النقرة الأولى يُكمل الشكل عند رفع الزر.
             Dim r As SnapResult = SnapAt(px)
             ' A release away from the slab leaves the shape pending, so the next click can
@@ -903,7 +903,7 @@ Public Class VelratoMarbleSketchCanvas
     End Function
 
     Private Sub CompleteShape(ByVal secondCm As PointF)
-        Dim startCm As PointF = _pendingCm, tool As VelratoMarbleSketchTool = _tool
+        Dim startCm As PointF = _pendingCm, tool As SilaMarbleSketchTool = _tool
         ' Pending is cleared before validation. A rejected second point means the user starts
         ' the shape again from a new first click.
         _pending = False : _hoverValid = False
@@ -911,7 +911,7 @@ Public Class VelratoMarbleSketchCanvas
             RaiseStatus("وصلت إلى الحد الأعلى للملاحظات.") : Invalidate() : Return
         End If
         Dim shape As VelratoMarbleSketchShape
-        If tool = VelratoMarbleSketchTool.Line OrElse tool = VelratoMarbleSketchTool.Dimension Then
+        If tool = SilaMarbleSketchTool.Line OrElse tool = SilaMarbleSketchTool.Dimension Then
             ' The clicked point is straightened again because it can differ from the last
             ' hover preview.
             secondCm = Straighten(startCm, secondCm)
@@ -922,8 +922,8 @@ Public Class VelratoMarbleSketchCanvas
             shape = New VelratoMarbleSketchShape With {
                 .Kind = "line",
                 .A = PointOf(startCm), .B = PointOf(secondCm),
-                .Arrows = If(tool = VelratoMarbleSketchTool.Dimension, 2, 0),
-                .Dashed = tool = VelratoMarbleSketchTool.Line}
+                .Arrows = If(tool = SilaMarbleSketchTool.Dimension, 2, 0),
+                .Dashed = tool = SilaMarbleSketchTool.Line}
         Else
             ' The rectangle is normalized to its top-left corner with positive size, so any
             ' drag direction gives the same shape.
@@ -935,7 +935,7 @@ Public Class VelratoMarbleSketchCanvas
                 RaiseStatus("اسحب أو انقر زاويتين متقابلتين لرسم الشكل.") : Invalidate() : Return
             End If
             shape = New VelratoMarbleSketchShape With {
-                .Kind = If(tool = VelratoMarbleSketchTool.Ellipse, "ellipse", "rect"),
+                .Kind = If(tool = SilaMarbleSketchTool.Ellipse, "ellipse", "rect"),
                 .A = New VelratoMarbleSketchPoint With {
                     .X = VelratoMarbleSketchMarkup.RoundCm(x),
                     .Y = VelratoMarbleSketchMarkup.RoundCm(y)},
@@ -999,15 +999,15 @@ Public Class VelratoMarbleSketchCanvas
         RaiseEvent StatusChanged(Me, New VelratoMarbleSketchStatusEventArgs(text))
     End Sub
 
-    Private Shared Function ToolHint(ByVal tool As VelratoMarbleSketchTool) As String
+    Private Shared Function ToolHint(ByVal tool As SilaMarbleSketchTool) As String
         Select Case tool
-            Case VelratoMarbleSketchTool.Line : Return "خط: انقر نقطة البداية ثم نقطة النهاية."
-            Case VelratoMarbleSketchTool.Dimension : Return "سهم قياس: انقر نقطة البداية ثم نقطة النهاية."
-            Case VelratoMarbleSketchTool.Text : Return "نص: انقر المكان ثم اكتب."
-            Case VelratoMarbleSketchTool.Rectangle : Return "مستطيل: انقر أو اسحب بين زاويتين."
-            Case VelratoMarbleSketchTool.Ellipse : Return "دائرة: انقر أو اسحب بين زاويتين."
-            Case VelratoMarbleSketchTool.Corner : Return "زاوية منحنية: انقر قرب الزاوية، وانقر عليها ثانية لإزالتها."
-            Case VelratoMarbleSketchTool.FreeDraw : Return "رسم حر: اضغط واسحب على الرسم لترسم بحرية."
+            Case SilaMarbleSketchTool.Line : Return "خط: انقر نقطة البداية ثم نقطة النهاية."
+            Case SilaMarbleSketchTool.Dimension : Return "سهم قياس: انقر نقطة البداية ثم نقطة النهاية."
+            Case SilaMarbleSketchTool.Text : Return "نص: انقر المكان ثم اكتب."
+            Case SilaMarbleSketchTool.Rectangle : Return "مستطيل: انقر أو اسحب بين زاويتين."
+            Case SilaMarbleSketchTool.Ellipse : Return "دائرة: انقر أو اسحب بين زاويتين."
+            Case SilaMarbleSketchTool.Corner : Return "زاوية منحنية: انقر قرب الزاوية، وانقر عليها ثانية لإزالتها."
+            Case SilaMarbleSketchTool.FreeDraw : Return "رسم حر: اضغط واسحب على الرسم لترسم بحرية."
             Case Else : Return "تحديد: انقر ملاحظة لاختيارها، واسحبها لتحريكها."
         End Select
     End Function
@@ -1026,10 +1026,10 @@ Public Class VelratoMarbleSketchCanvas
             g.FillRectangle(brush, body)
         End Using
         ' حدود القطعة: الحواف الأربع (المحددة في _edges أعرض).
-        DrawEdge(g, VelratoMarbleEdges.LengthOne, New PointF(body.Left, body.Top), New PointF(body.Right, body.Top))
-        DrawEdge(g, VelratoMarbleEdges.LengthTwo, New PointF(body.Left, body.Bottom), New PointF(body.Right, body.Bottom))
-        DrawEdge(g, VelratoMarbleEdges.WidthOne, New PointF(body.Left, body.Top), New PointF(body.Left, body.Bottom))
-        DrawEdge(g, VelratoMarbleEdges.WidthTwo, New PointF(body.Right, body.Top), New PointF(body.Right, body.Bottom))
+        DrawEdge(g, SilaMarbleEdges.LengthOne, New PointF(body.Left, body.Top), New PointF(body.Right, body.Top))
+        DrawEdge(g, SilaMarbleEdges.LengthTwo, New PointF(body.Left, body.Bottom), New PointF(body.Right, body.Bottom))
+        DrawEdge(g, SilaMarbleEdges.WidthOne, New PointF(body.Left, body.Top), New PointF(body.Left, body.Bottom))
+        DrawEdge(g, SilaMarbleEdges.WidthTwo, New PointF(body.Right, body.Top), New PointF(body.Right, body.Bottom))
         ' القياسات الخارجية وعدد القطع.
         Using brush As New SolidBrush(VelratoWorkspaceThemeHelper.WindowTextColor),
               sf As New StringFormat With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center,
@@ -1077,19 +1077,19 @@ Public Class VelratoMarbleSketchCanvas
             End Using
         End If
         ' The preview shows only when editing is allowed, matching PointerDown.
-        If _hoverValid AndAlso _tool <> VelratoMarbleSketchTool.SelectShape AndAlso _tool <> VelratoMarbleSketchTool.Corner AndAlso Editable() Then
+        If _hoverValid AndAlso _tool <> SilaMarbleSketchTool.SelectShape AndAlso _tool <> SilaMarbleSketchTool.Corner AndAlso Editable() Then
             Dim hp As PointF = VelratoMarbleSketchMarkupPainter.CmToPixel(body, _length, _width, _hoverCm.X, _hoverCm.Y)
             Using pen As New Pen(noteInk, 1.4F) With {.DashStyle = DashStyle.Dash}
                 If _pending Then
                     Dim sp As PointF = VelratoMarbleSketchMarkupPainter.CmToPixel(body, _length, _width, _pendingCm.X, _pendingCm.Y)
-                    If _tool = VelratoMarbleSketchTool.Line OrElse _tool = VelratoMarbleSketchTool.Dimension Then
+                    If _tool = SilaMarbleSketchTool.Line OrElse _tool = SilaMarbleSketchTool.Dimension Then
                         g.DrawLine(pen, sp, hp)
                     Else
                         ' The rectangle is normalized so that the preview also shows when
                         ' dragging up or left of the first point.
                         Dim r As RectangleF = RectangleF.FromLTRB(Math.Min(sp.X, hp.X), Math.Min(sp.Y, hp.Y),
                                                                    Math.Max(sp.X, hp.X), Math.Max(sp.Y, hp.Y))
-                        If _tool = VelratoMarbleSketchTool.Ellipse Then g.DrawEllipse(pen, r) Else g.DrawRectangle(pen, r.X, r.Y, r.Width, r.Height)
+                        If _tool = SilaMarbleSketchTool.Ellipse Then g.DrawEllipse(pen, r) Else g.DrawRectangle(pen, r.X, r.Y, r.Width, r.Height)
                     End If
                 End If
             End Using
@@ -1099,7 +1099,7 @@ Public Class VelratoMarbleSketchCanvas
         End If
     End Sub
 
-    Private Sub DrawEdge(ByVal g As Graphics, ByVal edge As VelratoMarbleEdges, ByVal first As PointF, ByVal last As PointF)
+    Private Sub DrawEdge(ByVal g As Graphics, ByVal edge As SilaMarbleEdges, ByVal first As PointF, ByVal last As PointF)
         ' Edges whose flag is set in _edges are drawn 6 px wide in the primary color. The
         ' others are drawn 2 px wide in the border color.
         Dim inactive As Boolean = (_edges And edge) = edge

@@ -9,21 +9,21 @@ Public NotInheritable Class VelratoMarbleSummaryBuilder
     End Sub
 
     ''' <summary>يبني الملخص من جدول الأسطر الموحد.</summary>
-    Public Shared Function Build(source As DataTable, mode As VelratoMarblePrintMode,
-                                 canViewWorkerWages As Boolean) As VelratoMarbleSummary
+    Public Shared Function Build(source As DataTable, mode As SilaMarblePrintMode,
+                                 canViewWorkerWages As Boolean) As SilaMarbleSummary
         ' A null source table throws before the permission check, so a missing table is reported
         ' as such and not as a permission error.
         If source Is Nothing Then Throw New ArgumentNullException("source")
         ' Only worker-pay mode needs the wages permission; the customer and services invoices
         ' build without it.
-        If mode = VelratoMarblePrintMode.InternalWorkerPay AndAlso Not canViewWorkerWages Then
+        If mode = SilaMarblePrintMode.InternalWorkerPay AndAlso Not canViewWorkerWages Then
             Throw New UnauthorizedAccessException("لا تتوفر لديك صلاحية عرض وطباعة أجور الفنيين.")
         End If
 
-        Dim result As New VelratoMarbleSummary()
-        Dim isCustomer As Boolean = mode = VelratoMarblePrintMode.CustomerInvoice
-        Dim isServices As Boolean = mode = VelratoMarblePrintMode.ServicesInvoice
-        Dim isWorker As Boolean = mode = VelratoMarblePrintMode.InternalWorkerPay
+        Dim result As New SilaMarbleSummary()
+        Dim isCustomer As Boolean = mode = SilaMarblePrintMode.CustomerInvoice
+        Dim isServices As Boolean = mode = SilaMarblePrintMode.ServicesInvoice
+        Dim isWorker As Boolean = mode = SilaMarblePrintMode.InternalWorkerPay
         ' When a worker-pay table has NetAmount, it supplies both item and service amounts, and
         ' WorkerAmount is ignored.
         Dim hasWorkerAmount As Boolean = isWorker AndAlso source.Columns.Contains("NetAmount")
@@ -190,9 +190,9 @@ Public NotInheritable Class VelratoMarbleSummaryBuilder
     End Function
 
     ''' <summary>ملخص ورقة المصنعيات ضمن كشف الأجور (بدون أسعار خامات).</summary>
-    Public Shared Function BuildForWagesSheet(sheet As DataTable) As VelratoMarbleSummary
+    Public Shared Function BuildForWagesSheet(sheet As DataTable) As SilaMarbleSummary
         If sheet Is Nothing Then Throw New ArgumentNullException("sheet")
-        Dim result As New VelratoMarbleSummary()
+        Dim result As New SilaMarbleSummary()
         result.ShowItemAmount = False
         result.ShowServiceAmount = True
         result.ServiceAmountCaption = "المستحق"

@@ -25,7 +25,7 @@ Public NotInheritable Class VelratoMarbleSummaryLayout
     ''' Renders <paramref name="summary"/> below the items table inside the report footer.
     ''' When the summary is empty no band content is shown.
     ''' </summary>
-    Public Shared Sub Apply(report As DevExpress.XtraReports.UI.XtraReport, summary As VelratoMarbleSummary,
+    Public Shared Sub Apply(report As DevExpress.XtraReports.UI.XtraReport, summary As SilaMarbleSummary,
                             Optional profit As VelratoMarbleProfit = Nothing)
         ' Only a report with a ReportFooterBand gets a section. Otherwise the call does
         ' nothing.
@@ -45,7 +45,7 @@ Public NotInheritable Class VelratoMarbleSummaryLayout
         ' A profit with no rows counts as absent, so its title never shows alone.
         Dim hasProfit = profit IsNot Nothing AndAlso profit.Rows.Rows.Count > 0
         ' A missing summary becomes a new one, so the members read below need no null checks.
-        If summary Is Nothing Then summary = New VelratoMarbleSummary()
+        If summary Is Nothing Then summary = New SilaMarbleSummary()
         Dim empty = summary.IsEmpty AndAlso Not hasProfit
 
         If band Is Nothing Then

@@ -9,8 +9,8 @@ Public Class VelratoMarbleEdgeControl
     Private _lengthCm As Decimal = 100D
     Private _widthCm As Decimal = 60D
     Private _pieceCount As Decimal = 1D
-    Private _edges As VelratoMarbleEdges
-    Private _hover As VelratoMarbleEdges
+    Private _edges As SilaMarbleEdges
+    Private _hover As SilaMarbleEdges
     Private _body As RectangleF
     Private _markup As String
 
@@ -61,14 +61,14 @@ Public Class VelratoMarbleEdgeControl
     End Property
 
     <DefaultValue(0)>
-    Public Property SelectedEdges As VelratoMarbleEdges
+    Public Property SelectedEdges As SilaMarbleEdges
         Get
             Return _edges
         End Get
         Set
             ' Masking to the four edge flags drops any other bits, so EdgesChanged is raised
             ' and a repaint queued only when a real edge changes.
-            Value = Value And (VelratoMarbleEdges.LengthOne Or VelratoMarbleEdges.LengthTwo Or VelratoMarbleEdges.WidthOne Or VelratoMarbleEdges.WidthTwo)
+            Value = Value And (SilaMarbleEdges.LengthOne Or SilaMarbleEdges.LengthTwo Or SilaMarbleEdges.WidthOne Or SilaMarbleEdges.WidthTwo)
             If _edges <> Value Then
                 _edges = Value
                 Invalidate()
@@ -129,17 +129,17 @@ Public Class VelratoMarbleEdgeControl
     ''' Each edge has a 12 px tolerance, and the length edges are tested first, so a click near
     ''' a corner toggles the top or bottom edge rather than a side.
     ''' </summary>
-    Private Function HitEdge(point As Point) As VelratoMarbleEdges
-        If _body.IsEmpty Then Return VelratoMarbleEdges.None
+    Private Function HitEdge(point As Point) As SilaMarbleEdges
+        If _body.IsEmpty Then Return SilaMarbleEdges.None
         If point.X >= _body.Left - 12F AndAlso point.X <= _body.Right + 12F Then
-            If Math.Abs(point.Y - _body.Top) <= 12F Then Return VelratoMarbleEdges.LengthOne
-            If Math.Abs(point.Y - _body.Bottom) <= 12F Then Return VelratoMarbleEdges.LengthTwo
+            If Math.Abs(point.Y - _body.Top) <= 12F Then Return SilaMarbleEdges.LengthOne
+            If Math.Abs(point.Y - _body.Bottom) <= 12F Then Return SilaMarbleEdges.LengthTwo
         End If
         If point.Y >= _body.Top - 12F AndAlso point.Y <= _body.Bottom + 12F Then
-            If Math.Abs(point.X - _body.Left) <= 12F Then Return VelratoMarbleEdges.WidthOne
-            If Math.Abs(point.X - _body.Right) <= 12F Then Return VelratoMarbleEdges.WidthTwo
+            If Math.Abs(point.X - _body.Left) <= 12F Then Return SilaMarbleEdges.WidthOne
+            If Math.Abs(point.X - _body.Right) <= 12F Then Return SilaMarbleEdges.WidthTwo
         End If
-        Return VelratoMarbleEdges.None
+        Return SilaMarbleEdges.None
     End Function
 
     Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
@@ -149,7 +149,7 @@ Public Class VelratoMarbleEdgeControl
         Dim edge = HitEdge(e.Location)
         ' Xor toggles the hit edge. A double-click sends two MouseDown events, so an edge that
         ' is double-clicked ends up unchanged.
-        If edge <> VelratoMarbleEdges.None Then SelectedEdges = _edges Xor edge
+        If edge <> SilaMarbleEdges.None Then SelectedEdges = _edges Xor edge
     End Sub
 
     Protected Overrides Sub OnMouseDoubleClick(e As MouseEventArgs)
@@ -157,7 +157,7 @@ Public Class VelratoMarbleEdgeControl
         If e.Button <> MouseButtons.Left OrElse _body.IsEmpty Then Return
         ' Only a double-click inside the body and clear of every edge raises
         ' BodyDoubleClicked.
-        If HitEdge(e.Location) = VelratoMarbleEdges.None AndAlso _body.Contains(e.Location) Then
+        If HitEdge(e.Location) = SilaMarbleEdges.None AndAlso _body.Contains(e.Location) Then
             RaiseEvent BodyDoubleClicked(Me, EventArgs.Empty)
         End If
     End Sub
@@ -168,13 +168,13 @@ Public Class VelratoMarbleEdgeControl
         ' Repaint only when the hovered edge changes, not on every mouse move.
         If hover = _hover Then Return
         _hover = hover
-        Cursor = If(hover = VelratoMarbleEdges.None, Cursors.Default, Cursors.Hand)
+        Cursor = If(hover = SilaMarbleEdges.None, Cursors.Default, Cursors.Hand)
         Invalidate()
     End Sub
 
     Protected Overrides Sub OnMouseLeave(e As EventArgs)
         MyBase.OnMouseLeave(e)
-        _hover = VelratoMarbleEdges.None
+        _hover = SilaMarbleEdges.None
         Cursor = Cursors.Default
         Invalidate()
     End Sub
@@ -188,18 +188,18 @@ Public Class VelratoMarbleEdgeControl
 
     Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
         MyBase.OnKeyDown(e)
-        Dim edge = VelratoMarbleEdges.None
+        Dim edge = SilaMarbleEdges.None
         Select Case e.KeyCode
             Case Keys.Up
-                edge = VelratoMarbleEdges.LengthOne
+                edge = SilaMarbleEdges.LengthOne
             Case Keys.Down
-                edge = VelratoMarbleEdges.LengthTwo
+                edge = SilaMarbleEdges.LengthTwo
             Case Keys.Left
-                edge = VelratoMarbleEdges.WidthOne
+                edge = SilaMarbleEdges.WidthOne
             Case Keys.Right
-                edge = VelratoMarbleEdges.WidthTwo
+                edge = SilaMarbleEdges.WidthTwo
         End Select
-        If edge = VelratoMarbleEdges.None Then Return
+        If edge = SilaMarbleEdges.None Then Return
         SelectedEdges = _edges Xor edge
         e.Handled = True
     End Sub

@@ -77,7 +77,7 @@ Public NotInheritable Class VelratoMarbleWagesSheet
 
         Dim lastGroup As String = String.Empty
 
-        For Each sourceRow As DataRow In VelratoMarbleReportProjection.OrderedRows(source, VelratoMarblePrintMode.OperationTicket)
+        For Each sourceRow As DataRow In VelratoMarbleReportProjection.OrderedRows(source, SilaMarblePrintMode.OperationTicket)
             ' Only service lines become wage rows. A null IsService counts as not a service.
             If Not ReadBoolean(sourceRow, "IsService") Then Continue For
 

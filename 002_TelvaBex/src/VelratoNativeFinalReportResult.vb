@@ -5,7 +5,7 @@
 ''' </summary>
 Friend Class VelratoNativeFinalReportResult
     Private _Table As System.Data.DataTable
-    Private _Report As Global.TelvaBex.VelratoGenericTableReport
+    Private _Report As Global.TelvaBex.SilaGenericTableReport
     Private _ScopeLabel As String
     Private _GrossIncome As Decimal
     Private _NetIncome As Decimal
@@ -21,11 +21,11 @@ Friend Class VelratoNativeFinalReportResult
         End Set
     End Property
 
-    Friend Property Report As Global.TelvaBex.VelratoGenericTableReport
+    Friend Property Report As Global.TelvaBex.SilaGenericTableReport
         Get
             Return _Report
         End Get
-        Set(ByVal value As Global.TelvaBex.VelratoGenericTableReport)
+        Set(ByVal value As Global.TelvaBex.SilaGenericTableReport)
             _Report = value
         End Set
     End Property

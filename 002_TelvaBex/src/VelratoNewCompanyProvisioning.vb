@@ -271,7 +271,7 @@ Public NotInheritable Class VelratoNewCompanyProvisioning
                                                     ' The store is built only to call EnsureSchema. The
                                                     ' zero ids, the empty Guid and the empty callback
                                                     ' carry no data here.
-                                                    Dim store = New VelratoArchiveReviewStore(connectionString, 0L, 0L, 0L, Guid.Empty, Sub(connection As SqlConnection, transaction As SqlTransaction, actionName As String)
+                                                    Dim store = New SilaArchiveReviewStore(connectionString, 0L, 0L, 0L, Guid.Empty, Sub(connection As SqlConnection, transaction As SqlTransaction, actionName As String)
                                                                                                                                        End Sub)
                                                     store.EnsureSchema()
                                                 End Sub)
@@ -282,7 +282,7 @@ Public NotInheritable Class VelratoNewCompanyProvisioning
                                                   End Using
                                               End Sub)
         RunCreator(report, "إعدادات الأشهر والأذكار", Sub()
-                                                          Dim store = New VelratoReligiousSettingsRepository(connectionString)
+                                                          Dim store = New SilaReligiousSettingsRepository(connectionString)
                                                           store.EnsureSchema()
                                                       End Sub)
         RunCreator(report, "تسليم تقارير الاستوديو", Sub() VelratoReportStudioDelivery.EnsureSchema(connectionString))

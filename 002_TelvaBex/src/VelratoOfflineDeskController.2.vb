@@ -7,13 +7,13 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
 
     ''' <summary>The ledger accounts whose name or number hold every word of the
     ''' search, up to the limit.</summary>
-    Public Function FindJournalAccounts(text As String, limit As Integer) As List(Of VelratoDeskParty)
-        Dim found As New List(Of VelratoDeskParty)
+    Public Function FindJournalAccounts(text As String, limit As Integer) As List(Of SilaDeskParty)
+        Dim found As New List(Of SilaDeskParty)
         If _snapshot Is Nothing Then Return found
         Dim words = VelratoOfflineSnapshot.Fold(text).Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
-        For Each acc As VelratoSnapLedgerAccount In _snapshot.Ledger
+        For Each acc As SilaSnapLedgerAccount In _snapshot.Ledger
             If MatchesWords(words, acc.Name & " " & acc.Number) Then
-                found.Add(New VelratoDeskParty With {.Id = acc.Id, .Name = acc.Name, .Number = acc.Number})
+                found.Add(New SilaDeskParty With {.Id = acc.Id, .Name = acc.Name, .Number = acc.Number})
                 ' The limit is tested only after an add, so a limit of zero or less still returns
                 ' the first match.
                 If found.Count >= limit Then Exit For
@@ -26,7 +26,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
 
     ''' <summary>Appends one journal line. The cashier names the account and the
     ''' sides; exactly one side must hold money, and neither may be negative.</summary>
-    Public Function AddJournalLine(doc As VelratoDeskDocument, accountId As Long, debit As Decimal, credit As Decimal, note As String) As String
+    Public Function AddJournalLine(doc As SilaDeskDocument, accountId As Long, debit As Decimal, credit As Decimal, note As String) As String
         If accountId <= 0 OrElse Not LedgerHas(accountId) Then Return JournalAccountLine
         Dim d = Decimal.Round(debit, 3)
         Dim c = Decimal.Round(credit, 3)
@@ -39,7 +39,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         Dim memo = (If(note, String.Empty)).Trim()
         ' The note is trimmed and cut to 300 characters.
         If memo.Length > 300 Then memo = memo.Substring(0, 300)
-        doc.JournalLines.Add(New VelratoDeskJournalLine With {
+        doc.JournalLines.Add(New SilaDeskJournalLine With {
             .LineId = "j" & (doc.JournalLines.Count + 1).ToString(CultureInfo.InvariantCulture) & Guid.NewGuid().ToString("N").Substring(0, 6),
             .AccountId = accountId, .AccountName = AccountName(accountId),
             .Debit = d, .Credit = c, .Note = memo})
@@ -47,13 +47,13 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     End Function
 
     ''' <summary>Removes a journal line the cashier took back.</summary>
-    Public Sub RemoveJournalLine(doc As VelratoDeskDocument, line As VelratoDeskJournalLine)
+    Public Sub RemoveJournalLine(doc As SilaDeskDocument, line As SilaDeskJournalLine)
         doc.JournalLines.Remove(line)
     End Sub
 
     ''' <summary>The checks every journal voucher passes. When all else is in
     ''' order, lines that do not balance are refused too.</summary>
-    Private Sub CheckJournal(doc As VelratoDeskDocument, book As VelratoSnapBook, check As VelratoDeskCheck)
+    Private Sub CheckJournal(doc As SilaDeskDocument, book As SilaSnapBook, check As VelratoDeskCheck)
         If doc.JournalLines.Count < 2 Then check.Refusals.Add(JournalMinLinesLine)
         If doc.Note.Length = 0 Then check.Refusals.Add(JournalNoteLine)
         If book.JournalCurrencyId > 0 AndAlso doc.CurrencyId <> book.JournalCurrencyId Then check.Refusals.Add(CurrencyLine)
@@ -64,7 +64,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
             check.Refusals.Add(CostCenterLine)
         End If
         Dim badAccount = False, badSide = False
-        For Each l As VelratoDeskJournalLine In doc.JournalLines
+        For Each l As SilaDeskJournalLine In doc.JournalLines
             If l.AccountId <= 0 OrElse Not LedgerHas(l.AccountId) Then badAccount = True
             If (l.Debit > 0D) = (l.Credit > 0D) Then badSide = True
         Next
@@ -86,10 +86,10 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ' ---------- Currency deals — buy and sell foreign money at a cash box ----------
 
     ''' <summary>A currency book's side accounts of one kind.</summary>
-    Public Function CurrencySideAccounts(book As VelratoSnapBook, side As Integer) As List(Of VelratoSnapSideAccount)
-        Dim result As New List(Of VelratoSnapSideAccount)
+    Public Function CurrencySideAccounts(book As SilaSnapBook, side As Integer) As List(Of SilaSnapSideAccount)
+        Dim result As New List(Of SilaSnapSideAccount)
         If book Is Nothing OrElse _snapshot Is Nothing Then Return result
-        For Each sa As VelratoSnapSideAccount In _snapshot.CurrencyAccounts
+        For Each sa As SilaSnapSideAccount In _snapshot.CurrencyAccounts
             If sa.SheetId = book.SheetId AndAlso sa.Side = side Then result.Add(sa)
         Next
         Return result
@@ -113,7 +113,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
 
     ''' <summary>Picking the foreign account also fixes the deal's currency and
     ''' the rate that goes with it.</summary>
-    Public Sub SetCurrencyAccount(doc As VelratoDeskDocument, accountId As Long)
+    Public Sub SetCurrencyAccount(doc As SilaDeskDocument, accountId As Long)
         doc.CurrencyAccountId = accountId
         Dim sa = _snapshot.CurrencyAccounts.FirstOrDefault(Function(a) a.AccountId = accountId)
         ' An account that is not a currency side account clears both the currency and the rate to
@@ -124,7 +124,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
 
     ''' <summary>The cash boxes a deal may take from or pay to — the cashier's
     ''' own, and (with permission) the allowed ones.</summary>
-    Public Function CurrencyCashBoxes(book As VelratoSnapBook) As List(Of KeyValuePair(Of Long, String))
+    Public Function CurrencyCashBoxes(book As SilaSnapBook) As List(Of KeyValuePair(Of Long, String))
         Dim result As New List(Of KeyValuePair(Of Long, String))
         If book Is Nothing OrElse _snapshot Is Nothing Then Return result
         ' The own cash box and card box may be the same account or may reappear among the allowed
@@ -157,15 +157,15 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     End Function
 
     ''' <summary>The converted value of a deal or a converter.</summary>
-    Public Shared Function CurrencyLocal(doc As VelratoDeskDocument) As Decimal
+    Public Shared Function CurrencyLocal(doc As SilaDeskDocument) As Decimal
         ' The result is rounded to three places away from zero. For example, 1.5 × 1.2345 =
         ' 1.85175 gives 1.852.
         Return Decimal.Round(doc.Amount * doc.Rate, 3, MidpointRounding.AwayFromZero)
     End Function
 
     ''' <summary>The checks of a currency deal.</summary>
-    Private Sub CheckCurrency(doc As VelratoDeskDocument, book As VelratoSnapBook, check As VelratoDeskCheck)
-        Dim sale = (doc.Mode = VelratoDeskMode.CurrencySale)
+    Private Sub CheckCurrency(doc As SilaDeskDocument, book As SilaSnapBook, check As VelratoDeskCheck)
+        Dim sale = (doc.Mode = SilaDeskMode.CurrencySale)
         ' Only side-1 accounts of the book count as the foreign account. An id that is set but not
         ' among them is refused as a missing right.
         Dim sa = CurrencySideAccounts(book, 1).FirstOrDefault(Function(a) a.AccountId = doc.CurrencyAccountId)
@@ -209,8 +209,8 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ' ---------- Vouchers — simple posting between accounts ----------
 
     ''' <summary>One ledger account by id, or Nothing.</summary>
-    Private Function LedgerAccount(accountId As Long) As VelratoSnapLedgerAccount
-        For Each acc As VelratoSnapLedgerAccount In _snapshot.Ledger
+    Private Function LedgerAccount(accountId As Long) As SilaSnapLedgerAccount
+        For Each acc As SilaSnapLedgerAccount In _snapshot.Ledger
             If acc.Id = accountId Then Return acc
         Next
         Return Nothing
@@ -219,8 +219,8 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' <summary>Looks up a voucher account — any ledger account the book may
     ''' use, except the fixed header account itself, which is chosen once at the
     ''' top and never appears on a line.</summary>
-    Public Function FindVoucherAccounts(text As String, doc As VelratoDeskDocument, limit As Integer) As List(Of VelratoDeskParty)
-        Dim found As New List(Of VelratoDeskParty)
+    Public Function FindVoucherAccounts(text As String, doc As SilaDeskDocument, limit As Integer) As List(Of SilaDeskParty)
+        Dim found As New List(Of SilaDeskParty)
         ' No limit is set here, so accounts filtered out below cannot use up the caller's limit.
         For Each p In FindJournalAccounts(text, Integer.MaxValue)
             If Not VoucherLineAllowed(doc, p.Id) OrElse p.Id = doc.HeaderAccountId Then Continue For
@@ -233,7 +233,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' <summary>A voucher line may go only to an account from the book's allowed
     ''' group, unless the book has no such group or the cashier may see the whole
     ''' tree.</summary>
-    Private Function VoucherLineAllowed(doc As VelratoDeskDocument, accountId As Long) As Boolean
+    Private Function VoucherLineAllowed(doc As SilaDeskDocument, accountId As Long) As Boolean
         Dim book = FindBook(doc.SheetId)
         ' Any account is allowed when there is no book, no group parent, or the right to see the
         ' whole tree. A book with a parent but no stored group allows nothing.
@@ -244,9 +244,9 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
 
     ''' <summary>The header account's two-sided total of a voucher's lines: Item1
     ''' is the sum of the lines' credit, Item2 the sum of their debit.</summary>
-    Public Shared Function VoucherHeaderSides(doc As VelratoDeskDocument) As Tuple(Of Decimal, Decimal)
+    Public Shared Function VoucherHeaderSides(doc As SilaDeskDocument) As Tuple(Of Decimal, Decimal)
         Dim ma As Decimal = 0D, da As Decimal = 0D
-        For Each l As VelratoDeskJournalLine In doc.JournalLines
+        For Each l As SilaDeskJournalLine In doc.JournalLines
             ma += Decimal.Round(l.Debit, 3)
             da += Decimal.Round(l.Credit, 3)
         Next
@@ -259,7 +259,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' <summary>The checks for a voucher — the shared journal ones plus the
     ''' header account and the nature rule: the header account too is held to its
     ''' side, by its two-sided total.</summary>
-    Private Sub CheckVoucher(doc As VelratoDeskDocument, book As VelratoSnapBook, check As VelratoDeskCheck)
+    Private Sub CheckVoucher(doc As SilaDeskDocument, book As SilaSnapBook, check As VelratoDeskCheck)
         If doc.HeaderAccountId <= 0 Then
             check.Refusals.Add(HeaderAccountLine)
         ElseIf book.EsalParentMa > 0 AndAlso doc.HeaderAccountId <> book.EsalParentMa Then
@@ -276,7 +276,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
             check.Refusals.Add(CostCenterLine)
         End If
         Dim skip = _snapshot.Can("accounting.skipaccountnature.access")
-        For Each l As VelratoDeskJournalLine In doc.JournalLines
+        For Each l As SilaDeskJournalLine In doc.JournalLines
             If l.AccountId <= 0 OrElse Not LedgerHas(l.AccountId) Then
                 check.Refusals.Add(JournalAccountLine)
             Else
@@ -309,7 +309,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
 
     ''' <summary>Appends one voucher line — the shared journal line, except the
     ''' fixed header account may not take part as a line of its own.</summary>
-    Public Function AddVoucherLine(doc As VelratoDeskDocument, accountId As Long, debit As Decimal, credit As Decimal, note As String) As String
+    Public Function AddVoucherLine(doc As SilaDeskDocument, accountId As Long, debit As Decimal, credit As Decimal, note As String) As String
         ' The group check applies only to known ledger accounts, so unknown ones still get the
         ' account refusal from AddJournalLine.
         If accountId > 0 AndAlso accountId = doc.HeaderAccountId Then Return VoucherHeaderLineLine
@@ -322,7 +322,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' <summary>The checks every manual stock-count voucher passes — service
     ''' goods hold no stock to count, and counted quantities are never
     ''' negative.</summary>
-    Private Sub CheckJard(doc As VelratoDeskDocument, book As VelratoSnapBook, check As VelratoDeskCheck)
+    Private Sub CheckJard(doc As SilaDeskDocument, book As SilaSnapBook, check As VelratoDeskCheck)
         ' The store must be one of the book's stores, and it must be the book's own store when the
         ' book fixes one.
         If doc.StoreId <= 0 OrElse StoresFor(book).All(Function(s) s.Id <> doc.StoreId) _
@@ -347,7 +347,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         RemoveDuplicates(check.Refusals)
     End Sub
 
-    Private Sub CheckCount(doc As VelratoDeskDocument, book As VelratoSnapBook, check As VelratoDeskCheck)
+    Private Sub CheckCount(doc As SilaDeskDocument, book As SilaSnapBook, check As VelratoDeskCheck)
         If doc.StoreId <= 0 OrElse StoresFor(book).All(Function(s) s.Id <> doc.StoreId) _
                OrElse (book.StoreId > 0 AndAlso doc.StoreId <> book.StoreId) Then check.Refusals.Add(StoreLine)
         Dim counted = 0
@@ -377,7 +377,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' <summary>The cashier may approve a stock count.</summary>
     Public ReadOnly Property CanApproveCount As Boolean
         Get
-            Return CanApprove(VelratoDeskMode.StockCount)
+            Return CanApprove(SilaDeskMode.StockCount)
         End Get
     End Property
 
@@ -389,13 +389,13 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     End Function
 
     ''' <summary>An item's default unit, or else its first unit with a factor.</summary>
-    Private Shared Function DefaultUnitOf(item As VelratoSnapItem) As VelratoSnapUnit
-        For Each u As VelratoSnapUnit In item.Units
+    Private Shared Function DefaultUnitOf(item As SilaSnapItem) As SilaSnapUnit
+        For Each u As SilaSnapUnit In item.Units
             ' A default unit without a positive factor is passed over. When no unit has a positive
             ' factor, Nothing is returned and ShowCountScope skips the item.
             If u.IsDefault AndAlso u.Factor > 0D Then Return u
         Next
-        For Each u As VelratoSnapUnit In item.Units
+        For Each u As SilaSnapUnit In item.Units
             If u.Factor > 0D Then Return u
         Next
         Return Nothing
@@ -403,8 +403,8 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
 
     ''' <summary>The stocked goods of the count's store that the book may use,
     ''' by name.</summary>
-    Private Function CountStoreItems(doc As VelratoDeskDocument) As List(Of VelratoSnapItem)
-        Dim result As New List(Of VelratoSnapItem)
+    Private Function CountStoreItems(doc As SilaDeskDocument) As List(Of SilaSnapItem)
+        Dim result As New List(Of SilaSnapItem)
         Dim book = FindBook(doc.SheetId)
         If book Is Nothing OrElse doc.StoreId <= 0 Then Return result
         For Each key As Long In _snapshot.Stock.Keys
@@ -416,7 +416,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
             End If
         Next
         ' Names that compare equal are ordered by id, so the list order stays fixed.
-        result.Sort(Function(x As VelratoSnapItem, y As VelratoSnapItem)
+        result.Sort(Function(x As SilaSnapItem, y As SilaSnapItem)
                         Dim order = String.Compare(x.Name, y.Name, StringComparison.CurrentCulture)
                         If order = 0 Then Return x.Id.CompareTo(y.Id)
                         Return order
@@ -425,7 +425,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     End Function
 
     ''' <summary>The categories of the goods a count may cover.</summary>
-    Public Function CountCategories(doc As VelratoDeskDocument) As List(Of String)
+    Public Function CountCategories(doc As SilaDeskDocument) As List(Of String)
         Dim seen As New HashSet(Of String)(StringComparer.Ordinal)
         Dim result As New List(Of String)
         If doc Is Nothing OrElse _snapshot Is Nothing Then Return result
@@ -441,7 +441,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
 
     ''' <summary>An item lies in the scope when the scope is "*", its category,
     ''' or a parent of its category.</summary>
-    Private Shared Function InCountScope(item As VelratoSnapItem, scope As String) As Boolean
+    Private Shared Function InCountScope(item As SilaSnapItem, scope As String) As Boolean
         If scope = "*" Then Return True
         Dim path = (If(item.CategoryPath, String.Empty)).Trim()
         ' The separator is " \ ", so scope "A" covers "A" and "A \ B" but not "AB".
@@ -450,8 +450,8 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
 
     ''' <summary>Replaces the uncounted lines with one empty line per item and
     ''' expiry date of the scope; returns the number of lines added.</summary>
-    Public Function ShowCountScope(doc As VelratoDeskDocument, scope As String) As Integer
-        If doc Is Nothing OrElse doc.Mode <> VelratoDeskMode.StockCount OrElse _snapshot Is Nothing Then Return 0
+    Public Function ShowCountScope(doc As SilaDeskDocument, scope As String) As Integer
+        If doc Is Nothing OrElse doc.Mode <> SilaDeskMode.StockCount OrElse _snapshot Is Nothing Then Return 0
         doc.CountScope = If(scope, String.Empty)
         ' Untouched placeholders go before anything else, so an empty scope simply clears them
         ' while counted lines stay.
@@ -499,8 +499,8 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     End Function
 
     ''' <summary>A new, empty count line without a price.</summary>
-    Private Shared Function NewCountLine(doc As VelratoDeskDocument, item As VelratoSnapItem, unit As VelratoSnapUnit, expiry As DateTime?, notCounted As Boolean) As VelratoDeskLine
-        Dim line As New VelratoDeskLine With {
+    Private Shared Function NewCountLine(doc As SilaDeskDocument, item As SilaSnapItem, unit As SilaSnapUnit, expiry As DateTime?, notCounted As Boolean) As SilaDeskLine
+        Dim line As New SilaDeskLine With {
             .LineId = "l" & (doc.Lines.Count + 1).ToString(CultureInfo.InvariantCulture) & Guid.NewGuid().ToString("N").Substring(0, 6),
             .Item = item, .Unit = unit}
         line.Quantity = 0D

@@ -19,15 +19,15 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
 
     Private _stopped As Boolean
     Private _appVersion As String
-    Private _pendingItems As List(Of VelratoDeskPendingItem)
+    Private _pendingItems As List(Of SilaDeskPendingItem)
 
-    Public Function ReadDetails(seq As Long) As VelratoDeskDetails
+    Public Function ReadDetails(seq As Long) As SilaDeskDetails
         Dim store As VelratoOfflineStore = AcquireStore()
         If store Is Nothing Then Return Nothing
         Try
-            Dim stored As VelratoOfflineStoredEntry = store.ReadEntry(seq)
+            Dim stored As SilaOfflineStoredEntry = store.ReadEntry(seq)
             If stored Is Nothing OrElse stored.Entry Is Nothing Then Return Nothing
-            Dim details As New VelratoDeskDetails With {.Row = RowOf(stored.State)}
+            Dim details As New SilaDeskDetails With {.Row = RowOf(stored.State)}
             Dim body As JObject = JObject.Parse(stored.Entry.Payload)
             Dim kind As String = stored.Entry.Kind
             details.Account = PartyOfBody(kind, body)
@@ -35,7 +35,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
             ' sheet_id still resolves to a book; an unknown id leaves BookName empty and its line
             ' is skipped.
             Dim bookId As Long = Convert.ToInt64(ParseDecimal(body("sheet_id")))
-            Dim book As VelratoSnapBook = _snapshot.FindBook(bookId)
+            Dim book As SilaSnapBook = _snapshot.FindBook(bookId)
             details.BookName = If(book Is Nothing, String.Empty, book.Name)
             details.Note = If(body("note") Is Nothing, String.Empty, CStr(body("note")))
             ' The first part is always the kind name with the entry reference; the other parts
@@ -166,15 +166,15 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
                 For Each item As JToken In rows
                     Dim row As JObject = TryCast(item, JObject)
                     If row Is Nothing Then Continue For
-                    Dim snap As VelratoSnapItem = _snapshot.FindItem(Convert.ToInt32(ParseDecimal(row("item_id"))))
-                    Dim unit As VelratoSnapUnit = If(snap Is Nothing, Nothing, snap.UnitById(Convert.ToInt32(ParseDecimal(row("unit_id")))))
+                    Dim snap As SilaSnapItem = _snapshot.FindItem(Convert.ToInt32(ParseDecimal(row("item_id"))))
+                    Dim unit As SilaSnapUnit = If(snap Is Nothing, Nothing, snap.UnitById(Convert.ToInt32(ParseDecimal(row("unit_id")))))
                     Dim name As String = If(snap Is Nothing, "—", snap.Name)
                     Dim unitName As String = If(unit Is Nothing, "", unit.Name)
                     ' An item missing from the snapshot is looked up by request id among pending
                     ' new items; if several match, the last one wins, and its first unit names the
                     ' line.
                     If snap Is Nothing AndAlso row("item_ref") IsNot Nothing Then
-                        For Each pending As VelratoDeskPendingItem In _pendingItems
+                        For Each pending As SilaDeskPendingItem In _pendingItems
                             If pending.RequestId = CStr(row("item_ref")) Then
                                 name = pending.Name
                                 unitName = pending.Item.Units(0).Name
@@ -233,7 +233,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         Dim store As VelratoOfflineStore = AcquireStore()
         If store Is Nothing Then Return String.Empty
         Try
-            Dim stored As VelratoOfflineStoredEntry = store.ReadEntry(seq)
+            Dim stored As SilaOfflineStoredEntry = store.ReadEntry(seq)
             If stored Is Nothing OrElse stored.Entry Is Nothing Then Return String.Empty
             Return PartyOfBody(stored.Entry.Kind, JObject.Parse(stored.Entry.Payload))
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
@@ -243,23 +243,23 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         End Try
     End Function
 
-    Public Function Reprint(seq As Long) As VelratoDeskPrintOutcome
+    Public Function Reprint(seq As Long) As SilaDeskPrintOutcome
         Dim store As VelratoOfflineStore = AcquireStore()
-        If store Is Nothing Then Return New VelratoDeskPrintOutcome()
-        Dim stored As VelratoOfflineStoredEntry = Nothing
+        If store Is Nothing Then Return New SilaDeskPrintOutcome()
+        Dim stored As SilaOfflineStoredEntry = Nothing
         Try
             stored = store.ReadEntry(seq)
         Finally
             ReleaseSoon()
         End Try
         If stored Is Nothing OrElse stored.Entry Is Nothing Then
-            Return New VelratoDeskPrintOutcome()
+            Return New SilaDeskPrintOutcome()
         End If
         Return PrintEntry(stored.Entry, stored.State.OfficialNo, True)
     End Function
 
-    Public Function Void(seq As Long, reason As String) As VelratoDeskVoidResult
-        Dim outcome As New VelratoDeskVoidResult
+    Public Function Void(seq As Long, reason As String) As SilaDeskVoidResult
+        Dim outcome As New SilaDeskVoidResult
         ' A stopped device is refused before the store is opened. The checks after it run in
         ' order, so an entry that is both voided and someone else's reports "already voided".
         If _stopped Then
@@ -272,7 +272,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
             Return outcome
         End If
         Try
-            Dim stored As VelratoOfflineStoredEntry = store.ReadEntry(seq)
+            Dim stored As SilaOfflineStoredEntry = store.ReadEntry(seq)
             If stored Is Nothing OrElse stored.Entry Is Nothing Then
                 outcome.Message = VoidMissingLine
             ElseIf stored.State.Voided Then
@@ -287,7 +287,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
                 ' Reason validation happens in CaptureVoid, and its status maps to the messages
                 ' below. CInt throws an overflow for ids beyond Integer range, which the catch
                 ' shows as a save failure.
-                Dim result As VelratoOfflineVoidResult = store.CaptureVoid(seq, reason,
+                Dim result As SilaOfflineVoidResult = store.CaptureVoid(seq, reason,
                     CInt(_userNo), CInt(_snapshot.BranchId), LocalNow.Invoke().ToString("yyyy-MM-dd", CultureInfo.InvariantCulture), _appVersion)
                 Select Case result.Status
                     Case VelratoOfflineVoidStatus.Ok
@@ -339,7 +339,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         If store Is Nothing Then Return 0
         Try
             Dim count As Integer = 0
-            For Each info As VelratoOfflineStateInfo In store.ListStates()
+            For Each info As SilaOfflineStateInfo In store.ListStates()
                 ' Everything not "done" counts here, including voided entries and every kind, so
                 ' this can exceed WaitingCount.
                 If info.State <> "done" Then count += 1
@@ -350,10 +350,10 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         End Try
     End Function
 
-    Public Function ExportToFolder(folder As String) As VelratoOfflineFileExportResult
+    Public Function ExportToFolder(folder As String) As SilaOfflineFileExportResult
         Dim store As VelratoOfflineStore = AcquireStore()
         ' An unavailable store gives a "not_provisioned" status instead of an exception.
-        If store Is Nothing Then Return New VelratoOfflineFileExportResult With {.Status = "not_provisioned"}
+        If store Is Nothing Then Return New SilaOfflineFileExportResult With {.Status = "not_provisioned"}
         Try
             Return VelratoOfflineFileSync.Export(store, folder, Nothing)
         Finally
@@ -366,7 +366,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         If store Is Nothing Then Return 0
         Try
             Dim count As Integer = 0
-            For Each info As VelratoOfflineStateInfo In store.ListStates()
+            For Each info As SilaOfflineStateInfo In store.ListStates()
                 ' Only desk kinds that are not voided and are still pending or deposited count as
                 ' waiting.
                 If info.Voided OrElse IsDeskKind(info.Kind) = False Then Continue For

@@ -17,7 +17,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' <summary>علامة وصفية لسطر عدّ المخزون الذي اعتمده المدير قبل إرساله.</summary>
     Public Const CountApprovedMark As String = " (ترحيل عند الوصول)"
 
-    Private _status As VelratoDeskOpenStatus
+    Private _status As SilaDeskOpenStatus
 
     Public Const WaitingSavedLine As String = "المستند محفوظ في الشركة، وينتظر اعتماد المحاسب."
     Public Const QueueApprovedSuffix As String = "اعتمدتَه"
@@ -35,24 +35,24 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         Return WaitingSavedLine
     End Function
 
-    Public Function QueueRows(filter As String) As List(Of VelratoDeskQueueRow)
-        Dim rows As New List(Of VelratoDeskQueueRow)
+    Public Function QueueRows(filter As String) As List(Of SilaDeskQueueRow)
+        Dim rows As New List(Of SilaDeskQueueRow)
         ' The status is only checked when no snapshot is loaded; with a snapshot the list is built
         ' whatever the status.
-        If Me._snapshot Is Nothing AndAlso Me._status <> VelratoDeskOpenStatus.Ready Then Return rows
+        If Me._snapshot Is Nothing AndAlso Me._status <> SilaDeskOpenStatus.Ready Then Return rows
         Dim store As VelratoOfflineStore = Me.AcquireStore()
         If store Is Nothing Then Return rows
         Try
 
             Dim today As String = Me.LocalNow.Invoke().ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
-            Dim all As List(Of VelratoOfflineStateInfo) = store.ListStates()
+            Dim all As List(Of SilaOfflineStateInfo) = store.ListStates()
             ' Only the first entry seen for each request id is kept, so the ref shown for a
             ' replacement depends on the order ListStates returns.
             Dim latest As New Dictionary(Of String, String)(StringComparer.Ordinal)
-            For Each e As VelratoOfflineStateInfo In all
+            For Each e As SilaOfflineStateInfo In all
                 If IsDeskKind(e.Kind) AndAlso Not latest.ContainsKey(e.RequestId) Then latest(e.RequestId) = e.Ref
             Next
-            For Each e As VelratoOfflineStateInfo In all
+            For Each e As SilaOfflineStateInfo In all
                 If Not IsDeskKind(e.Kind) OrElse e.UserNo <> Me._userNo Then Continue For
                 Dim include As Boolean
                 Select Case filter
@@ -73,7 +73,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
                         include = True
                 End Select
                 If Not include Then Continue For
-                Dim row As VelratoDeskQueueRow = Me.RowOf(e)
+                Dim row As SilaDeskQueueRow = Me.RowOf(e)
                 If e.Voided Then
                     Dim replacementRef As String = Nothing
                     ' A voided document that was replaced by an edit shows the replacement's ref
@@ -94,8 +94,8 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         Return rows
     End Function
 
-    Private Function RowOf(st As VelratoOfflineStateInfo) As VelratoDeskQueueRow
-        Dim row As New VelratoDeskQueueRow With {.Seq = st.Seq, .Ref = st.Ref, .Kind = st.Kind,
+    Private Function RowOf(st As SilaOfflineStateInfo) As SilaDeskQueueRow
+        Dim row As New SilaDeskQueueRow With {.Seq = st.Seq, .Ref = st.Ref, .Kind = st.Kind,
                                               .KindText = Me.KindName(st.Kind), .State = st.State, .Voided = st.Voided,
                                               .StateText = Me.StateName(st.State, st.Voided), .OfficialNo = st.OfficialNo,
                                               .CapturedLocal = Date.SpecifyKind(st.CapturedUtc, DateTimeKind.Utc).ToLocalTime(),
@@ -137,7 +137,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     End Function
 
     Private Function PendingPartyName(refText As String) As String
-        For Each p As VelratoDeskParty In Me.PendingParties()
+        For Each p As SilaDeskParty In Me.PendingParties()
             If p.Ref = refText Then Return p.Name
         Next
         Return String.Empty
@@ -163,7 +163,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
                 ' A zero store id falls back to the user's store, then to the sheet's store when
                 ' the sheet has one.
                 If fromStore = 0 Then fromStore = Me._snapshot.User.StoreId
-                Dim book As VelratoSnapBook = Me._snapshot.FindBook(CLng(Me.ParseDecimal(body("sheet_id"))))
+                Dim book As SilaSnapBook = Me._snapshot.FindBook(CLng(Me.ParseDecimal(body("sheet_id"))))
                 If CInt(Me.ParseDecimal(body("store_id"))) = 0 AndAlso book IsNot Nothing AndAlso book.StoreId > 0 Then fromStore = book.StoreId
                 Return Me.StoreName(fromStore) & " ← " & Me.StoreName(CInt(Me.ParseDecimal(body("to_store_id"))))
             Case "stock.opening"
@@ -198,7 +198,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     End Function
 
     Private Function StoreName(storeId As Integer) As String
-        For Each s As VelratoSnapStore In Me._snapshot.Stores
+        For Each s As SilaSnapStore In Me._snapshot.Stores
             If s.Id = storeId Then Return s.Name
         Next
         ' An unknown store id is shown as its number.

@@ -18,7 +18,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' <summary>
     ''' Created empty on first use by PendingParties. Callers add to that same list.
     ''' </summary>
-    Private _pendingParties As List(Of VelratoDeskParty)
+    Private _pendingParties As List(Of SilaDeskParty)
 
 #Region "Mode map"
 
@@ -27,35 +27,35 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' mode not listed, CategoryCard included, falls to "category.create", so a new mode must be
     ''' added here or it is treated as a category.
     ''' </summary>
-    Public Shared Function KindText(ByVal mode As VelratoDeskMode) As String
+    Public Shared Function KindText(ByVal mode As SilaDeskMode) As String
         Select Case mode
-            Case VelratoDeskMode.Sale : Return "sale.invoice"
-            Case VelratoDeskMode.SaleReturn : Return "sale.return"
-            Case VelratoDeskMode.Collection : Return "receipt.collection"
-            Case VelratoDeskMode.Payment : Return "receipt.payment"
-            Case VelratoDeskMode.PurchaseInvoice : Return "purchase.invoice"
-            Case VelratoDeskMode.PurchaseReturn : Return "purchase.return"
-            Case VelratoDeskMode.PurchaseQuotation : Return "purchase.quotation"
-            Case VelratoDeskMode.PurchaseOrder : Return "purchase.order"
-            Case VelratoDeskMode.SaleQuotation : Return "sale.quotation"
-            Case VelratoDeskMode.SupplyOrder : Return "sale.supplyorder"
-            Case VelratoDeskMode.StockTransfer : Return "stock.transfer"
-            Case VelratoDeskMode.StockIssue : Return "stock.issue"
-            Case VelratoDeskMode.StockReceipt : Return "stock.receipt"
-            Case VelratoDeskMode.StockOpening : Return "stock.opening"
-            Case VelratoDeskMode.Journal : Return "journal.entry"
-            Case VelratoDeskMode.CustomerCard, VelratoDeskMode.SupplierCard : Return "account.create"
-            Case VelratoDeskMode.ItemCard : Return "item.create"
-            Case VelratoDeskMode.CurrencyPurchase : Return "currency.purchase"
-            Case VelratoDeskMode.CurrencySale : Return "currency.sale"
-            Case VelratoDeskMode.Voucher : Return "financialtxn.entry"
-            Case VelratoDeskMode.StockCount : Return "stock.count.submit"
-            Case VelratoDeskMode.ItemStocktake : Return "stock.jard"
-            Case VelratoDeskMode.CashSettlement : Return "settlement.cash"
-            Case VelratoDeskMode.CardSettlement : Return "settlement.card"
-            Case VelratoDeskMode.ShiftOpen : Return "shift.open"
-            Case VelratoDeskMode.ShiftClose : Return "shift.close"
-            Case VelratoDeskMode.Transfer : Return "receipt.transfer"
+            Case SilaDeskMode.Sale : Return "sale.invoice"
+            Case SilaDeskMode.SaleReturn : Return "sale.return"
+            Case SilaDeskMode.Collection : Return "receipt.collection"
+            Case SilaDeskMode.Payment : Return "receipt.payment"
+            Case SilaDeskMode.PurchaseInvoice : Return "purchase.invoice"
+            Case SilaDeskMode.PurchaseReturn : Return "purchase.return"
+            Case SilaDeskMode.PurchaseQuotation : Return "purchase.quotation"
+            Case SilaDeskMode.PurchaseOrder : Return "purchase.order"
+            Case SilaDeskMode.SaleQuotation : Return "sale.quotation"
+            Case SilaDeskMode.SupplyOrder : Return "sale.supplyorder"
+            Case SilaDeskMode.StockTransfer : Return "stock.transfer"
+            Case SilaDeskMode.StockIssue : Return "stock.issue"
+            Case SilaDeskMode.StockReceipt : Return "stock.receipt"
+            Case SilaDeskMode.StockOpening : Return "stock.opening"
+            Case SilaDeskMode.Journal : Return "journal.entry"
+            Case SilaDeskMode.CustomerCard, SilaDeskMode.SupplierCard : Return "account.create"
+            Case SilaDeskMode.ItemCard : Return "item.create"
+            Case SilaDeskMode.CurrencyPurchase : Return "currency.purchase"
+            Case SilaDeskMode.CurrencySale : Return "currency.sale"
+            Case SilaDeskMode.Voucher : Return "financialtxn.entry"
+            Case SilaDeskMode.StockCount : Return "stock.count.submit"
+            Case SilaDeskMode.ItemStocktake : Return "stock.jard"
+            Case SilaDeskMode.CashSettlement : Return "settlement.cash"
+            Case SilaDeskMode.CardSettlement : Return "settlement.card"
+            Case SilaDeskMode.ShiftOpen : Return "shift.open"
+            Case SilaDeskMode.ShiftClose : Return "shift.close"
+            Case SilaDeskMode.Transfer : Return "receipt.transfer"
             Case Else : Return "category.create"
         End Select
     End Function
@@ -63,36 +63,36 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' <summary>
     ''' Returns the caption for a mode. As in KindText, any unlisted mode gets the category caption.
     ''' </summary>
-    Public Shared Function ModeCaption(ByVal mode As VelratoDeskMode) As String
+    Public Shared Function ModeCaption(ByVal mode As SilaDeskMode) As String
         Select Case mode
-            Case VelratoDeskMode.Sale : Return "فاتورة مبيعات"
-            Case VelratoDeskMode.SaleReturn : Return "مرتجع مبيعات"
-            Case VelratoDeskMode.Collection : Return "إيصال قبض"
-            Case VelratoDeskMode.Payment : Return "إيصال دفع"
-            Case VelratoDeskMode.PurchaseInvoice : Return "فاتورة مشتريات"
-            Case VelratoDeskMode.PurchaseReturn : Return "فاتورة مردودات مشتريات"
-            Case VelratoDeskMode.PurchaseQuotation : Return "طلب شراء"
-            Case VelratoDeskMode.PurchaseOrder : Return "أمر شراء"
-            Case VelratoDeskMode.SaleQuotation : Return "عرض سعر"
-            Case VelratoDeskMode.SupplyOrder : Return "أمر بيع"
-            Case VelratoDeskMode.StockTransfer : Return "مذكرة مخزون"
-            Case VelratoDeskMode.StockIssue : Return "إذن صرف"
-            Case VelratoDeskMode.StockReceipt : Return "إذن استلام"
-            Case VelratoDeskMode.StockOpening : Return "مخزون أول المدة"
-            Case VelratoDeskMode.Journal : Return "القيود المالية"
-            Case VelratoDeskMode.CustomerCard : Return "بطاقة عميل"
-            Case VelratoDeskMode.SupplierCard : Return "بطاقة مورد"
-            Case VelratoDeskMode.ItemCard : Return "بطاقة صنف"
-            Case VelratoDeskMode.CurrencyPurchase : Return "إذن شراء عملة"
-            Case VelratoDeskMode.CurrencySale : Return "إذن بيع عملة"
-            Case VelratoDeskMode.Voucher : Return "سند مالي"
-            Case VelratoDeskMode.StockCount : Return "مذكرة جرد"
-            Case VelratoDeskMode.ItemStocktake : Return "تسوية جردية"
-            Case VelratoDeskMode.CashSettlement : Return "تسوية خزينة"
-            Case VelratoDeskMode.CardSettlement : Return "تسوية بطاقة"
-            Case VelratoDeskMode.ShiftOpen : Return "فتح وردية"
-            Case VelratoDeskMode.ShiftClose : Return "إقفال وردية"
-            Case VelratoDeskMode.Transfer : Return "إيصال تسوية"
+            Case SilaDeskMode.Sale : Return "فاتورة مبيعات"
+            Case SilaDeskMode.SaleReturn : Return "مرتجع مبيعات"
+            Case SilaDeskMode.Collection : Return "إيصال قبض"
+            Case SilaDeskMode.Payment : Return "إيصال دفع"
+            Case SilaDeskMode.PurchaseInvoice : Return "فاتورة مشتريات"
+            Case SilaDeskMode.PurchaseReturn : Return "فاتورة مردودات مشتريات"
+            Case SilaDeskMode.PurchaseQuotation : Return "طلب شراء"
+            Case SilaDeskMode.PurchaseOrder : Return "أمر شراء"
+            Case SilaDeskMode.SaleQuotation : Return "عرض سعر"
+            Case SilaDeskMode.SupplyOrder : Return "أمر بيع"
+            Case SilaDeskMode.StockTransfer : Return "مذكرة مخزون"
+            Case SilaDeskMode.StockIssue : Return "إذن صرف"
+            Case SilaDeskMode.StockReceipt : Return "إذن استلام"
+            Case SilaDeskMode.StockOpening : Return "مخزون أول المدة"
+            Case SilaDeskMode.Journal : Return "القيود المالية"
+            Case SilaDeskMode.CustomerCard : Return "بطاقة عميل"
+            Case SilaDeskMode.SupplierCard : Return "بطاقة مورد"
+            Case SilaDeskMode.ItemCard : Return "بطاقة صنف"
+            Case SilaDeskMode.CurrencyPurchase : Return "إذن شراء عملة"
+            Case SilaDeskMode.CurrencySale : Return "إذن بيع عملة"
+            Case SilaDeskMode.Voucher : Return "سند مالي"
+            Case SilaDeskMode.StockCount : Return "مذكرة جرد"
+            Case SilaDeskMode.ItemStocktake : Return "تسوية جردية"
+            Case SilaDeskMode.CashSettlement : Return "تسوية خزينة"
+            Case SilaDeskMode.CardSettlement : Return "تسوية بطاقة"
+            Case SilaDeskMode.ShiftOpen : Return "فتح وردية"
+            Case SilaDeskMode.ShiftClose : Return "إقفال وردية"
+            Case SilaDeskMode.Transfer : Return "إيصال تسوية"
             Case Else : Return "فئة أصناف"
         End Select
     End Function
@@ -101,56 +101,56 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' Modes whose documents carry item lines: invoice bodies, stock bodies, stock count and
     ''' stocktake.
     ''' </summary>
-    Public Shared Function IsLineMode(ByVal mode As VelratoDeskMode) As Boolean
-        Return mode = VelratoDeskMode.Sale OrElse mode = VelratoDeskMode.SaleReturn OrElse
+    Public Shared Function IsLineMode(ByVal mode As SilaDeskMode) As Boolean
+        Return mode = SilaDeskMode.Sale OrElse mode = SilaDeskMode.SaleReturn OrElse
                IsInvoiceBody(mode) OrElse IsStockBody(mode) OrElse
-               mode = VelratoDeskMode.StockCount OrElse mode = VelratoDeskMode.ItemStocktake
+               mode = SilaDeskMode.StockCount OrElse mode = SilaDeskMode.ItemStocktake
     End Function
 
-    Public Shared Function IsInvoiceBody(ByVal mode As VelratoDeskMode) As Boolean
-        Return mode = VelratoDeskMode.Sale OrElse mode = VelratoDeskMode.SaleReturn OrElse
-               mode = VelratoDeskMode.PurchaseInvoice OrElse mode = VelratoDeskMode.PurchaseReturn OrElse
-               mode = VelratoDeskMode.PurchaseQuotation OrElse mode = VelratoDeskMode.PurchaseOrder OrElse
-               mode = VelratoDeskMode.SaleQuotation OrElse mode = VelratoDeskMode.SupplyOrder
+    Public Shared Function IsInvoiceBody(ByVal mode As SilaDeskMode) As Boolean
+        Return mode = SilaDeskMode.Sale OrElse mode = SilaDeskMode.SaleReturn OrElse
+               mode = SilaDeskMode.PurchaseInvoice OrElse mode = SilaDeskMode.PurchaseReturn OrElse
+               mode = SilaDeskMode.PurchaseQuotation OrElse mode = SilaDeskMode.PurchaseOrder OrElse
+               mode = SilaDeskMode.SaleQuotation OrElse mode = SilaDeskMode.SupplyOrder
     End Function
 
-    Public Shared Function IsStockBody(ByVal mode As VelratoDeskMode) As Boolean
-        Return mode = VelratoDeskMode.StockTransfer OrElse mode = VelratoDeskMode.StockIssue OrElse
-               mode = VelratoDeskMode.StockReceipt OrElse mode = VelratoDeskMode.StockOpening
+    Public Shared Function IsStockBody(ByVal mode As SilaDeskMode) As Boolean
+        Return mode = SilaDeskMode.StockTransfer OrElse mode = SilaDeskMode.StockIssue OrElse
+               mode = SilaDeskMode.StockReceipt OrElse mode = SilaDeskMode.StockOpening
     End Function
 
-    Public Shared Function IsReceiptMode(ByVal mode As VelratoDeskMode) As Boolean
-        Return mode = VelratoDeskMode.Collection OrElse mode = VelratoDeskMode.Payment
+    Public Shared Function IsReceiptMode(ByVal mode As SilaDeskMode) As Boolean
+        Return mode = SilaDeskMode.Collection OrElse mode = SilaDeskMode.Payment
     End Function
 
     ''' <summary>
     ''' Transfer counts as receipt-like but is not IsReceiptMode. Books filters Transfer books by
     ''' the non-receipt rule.
     ''' </summary>
-    Public Shared Function IsReceiptLike(ByVal mode As VelratoDeskMode) As Boolean
-        Return IsReceiptMode(mode) OrElse mode = VelratoDeskMode.Transfer
+    Public Shared Function IsReceiptLike(ByVal mode As SilaDeskMode) As Boolean
+        Return IsReceiptMode(mode) OrElse mode = SilaDeskMode.Transfer
     End Function
 
-    Public Shared Function IsSettlementMode(ByVal mode As VelratoDeskMode) As Boolean
-        Return mode = VelratoDeskMode.CashSettlement OrElse mode = VelratoDeskMode.CardSettlement
+    Public Shared Function IsSettlementMode(ByVal mode As SilaDeskMode) As Boolean
+        Return mode = SilaDeskMode.CashSettlement OrElse mode = SilaDeskMode.CardSettlement
     End Function
 
-    Public Shared Function IsCardMode(ByVal mode As VelratoDeskMode) As Boolean
-        Return mode = VelratoDeskMode.CustomerCard OrElse mode = VelratoDeskMode.SupplierCard OrElse
-               mode = VelratoDeskMode.ItemCard OrElse mode = VelratoDeskMode.CategoryCard
+    Public Shared Function IsCardMode(ByVal mode As SilaDeskMode) As Boolean
+        Return mode = SilaDeskMode.CustomerCard OrElse mode = SilaDeskMode.SupplierCard OrElse
+               mode = SilaDeskMode.ItemCard OrElse mode = SilaDeskMode.CategoryCard
     End Function
 
-    Public Shared Function IsPurchaseSide(ByVal mode As VelratoDeskMode) As Boolean
-        Return mode = VelratoDeskMode.PurchaseInvoice OrElse mode = VelratoDeskMode.PurchaseReturn OrElse
-               mode = VelratoDeskMode.PurchaseQuotation OrElse mode = VelratoDeskMode.PurchaseOrder
+    Public Shared Function IsPurchaseSide(ByVal mode As SilaDeskMode) As Boolean
+        Return mode = SilaDeskMode.PurchaseInvoice OrElse mode = SilaDeskMode.PurchaseReturn OrElse
+               mode = SilaDeskMode.PurchaseQuotation OrElse mode = SilaDeskMode.PurchaseOrder
     End Function
 
     ''' <summary>
     ''' Only sales, sale returns and collections print.
     ''' </summary>
-    Public Shared Function Prints(ByVal mode As VelratoDeskMode) As Boolean
-        Return mode = VelratoDeskMode.Sale OrElse mode = VelratoDeskMode.SaleReturn OrElse
-               mode = VelratoDeskMode.Collection
+    Public Shared Function Prints(ByVal mode As SilaDeskMode) As Boolean
+        Return mode = SilaDeskMode.Sale OrElse mode = SilaDeskMode.SaleReturn OrElse
+               mode = SilaDeskMode.Collection
     End Function
 
     ''' <summary>
@@ -158,21 +158,21 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' and FindParties compare against these literals, so renaming a value silently changes party
     ''' search. "none" turns off party lookup entirely.
     ''' </summary>
-    Public Shared Function AccountRule(ByVal mode As VelratoDeskMode) As String
+    Public Shared Function AccountRule(ByVal mode As SilaDeskMode) As String
         Select Case mode
-            Case VelratoDeskMode.StockTransfer, VelratoDeskMode.StockOpening, _
-                 VelratoDeskMode.StockCount, VelratoDeskMode.ItemStocktake
+            Case SilaDeskMode.StockTransfer, SilaDeskMode.StockOpening, _
+                 SilaDeskMode.StockCount, SilaDeskMode.ItemStocktake
                 Return "none"
-            Case VelratoDeskMode.PurchaseInvoice, VelratoDeskMode.PurchaseReturn
+            Case SilaDeskMode.PurchaseInvoice, SilaDeskMode.PurchaseReturn
                 Return "required"
-            Case VelratoDeskMode.Sale, VelratoDeskMode.SaleReturn
+            Case SilaDeskMode.Sale, SilaDeskMode.SaleReturn
                 Return "walkin"
             Case Else
                 Return "optional"
         End Select
     End Function
 
-    Public Shared Function TakesDiscount(ByVal mode As VelratoDeskMode) As Boolean
+    Public Shared Function TakesDiscount(ByVal mode As SilaDeskMode) As Boolean
         Return IsInvoiceBody(mode)
     End Function
 
@@ -180,48 +180,48 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' An empty key means the mode has no approve right, and CanApprove then returns False. This
     ''' list must stay in step with TakesApprove. Every mode listed there has a key here.
     ''' </summary>
-    Private Function SnapshotApproveKey(ByVal mode As VelratoDeskMode) As String
+    Private Function SnapshotApproveKey(ByVal mode As SilaDeskMode) As String
         Select Case mode
-            Case VelratoDeskMode.Sale, VelratoDeskMode.SaleReturn, _
-                 VelratoDeskMode.PurchaseInvoice, VelratoDeskMode.PurchaseReturn, _
-                 VelratoDeskMode.PurchaseQuotation, VelratoDeskMode.PurchaseOrder, _
-                 VelratoDeskMode.SaleQuotation, VelratoDeskMode.SupplyOrder, _
-                 VelratoDeskMode.StockTransfer, VelratoDeskMode.StockIssue, _
-                 VelratoDeskMode.StockReceipt, VelratoDeskMode.StockOpening
+            Case SilaDeskMode.Sale, SilaDeskMode.SaleReturn, _
+                 SilaDeskMode.PurchaseInvoice, SilaDeskMode.PurchaseReturn, _
+                 SilaDeskMode.PurchaseQuotation, SilaDeskMode.PurchaseOrder, _
+                 SilaDeskMode.SaleQuotation, SilaDeskMode.SupplyOrder, _
+                 SilaDeskMode.StockTransfer, SilaDeskMode.StockIssue, _
+                 SilaDeskMode.StockReceipt, SilaDeskMode.StockOpening
                 Return _
                     VelratoPermissionCatalog.DocumentPermissionKey(EngineKind(mode), "approve")
-            Case VelratoDeskMode.Journal, VelratoDeskMode.CashSettlement, _
-                 VelratoDeskMode.CardSettlement
+            Case SilaDeskMode.Journal, SilaDeskMode.CashSettlement, _
+                 SilaDeskMode.CardSettlement
                 Return "accounting.journal.approve"
-            Case VelratoDeskMode.CurrencyPurchase
+            Case SilaDeskMode.CurrencyPurchase
                 ' Receipt kinds 19 and 20 are also the ones HasKindRight checks for the currency
                 ' create rights.
                 Return _
                     VelratoPermissionCatalog.ReceiptPermissionKey(19L, "approve")
-            Case VelratoDeskMode.CurrencySale
+            Case SilaDeskMode.CurrencySale
                 Return _
                     VelratoPermissionCatalog.ReceiptPermissionKey(20L, "approve")
-            Case VelratoDeskMode.Voucher
+            Case SilaDeskMode.Voucher
                 Return "accounting.financialtxn.approve"
-            Case VelratoDeskMode.StockCount
+            Case SilaDeskMode.StockCount
                 Return "inventory.countmemo.approve"
             Case Else
                 Return String.Empty
         End Select
     End Function
 
-    Public Shared Function TakesApprove(ByVal mode As VelratoDeskMode) As Boolean
+    Public Shared Function TakesApprove(ByVal mode As SilaDeskMode) As Boolean
         Select Case mode
-            Case VelratoDeskMode.Sale, VelratoDeskMode.SaleReturn, _
-                 VelratoDeskMode.PurchaseInvoice, VelratoDeskMode.PurchaseReturn, _
-                 VelratoDeskMode.PurchaseQuotation, VelratoDeskMode.PurchaseOrder, _
-                 VelratoDeskMode.SaleQuotation, VelratoDeskMode.SupplyOrder, _
-                 VelratoDeskMode.StockTransfer, VelratoDeskMode.StockIssue, _
-                 VelratoDeskMode.StockReceipt, VelratoDeskMode.StockOpening, _
-                 VelratoDeskMode.Journal, VelratoDeskMode.CurrencyPurchase, _
-                 VelratoDeskMode.Voucher, VelratoDeskMode.StockCount, _
-                 VelratoDeskMode.CashSettlement, VelratoDeskMode.CardSettlement, _
-                 VelratoDeskMode.CurrencySale
+            Case SilaDeskMode.Sale, SilaDeskMode.SaleReturn, _
+                 SilaDeskMode.PurchaseInvoice, SilaDeskMode.PurchaseReturn, _
+                 SilaDeskMode.PurchaseQuotation, SilaDeskMode.PurchaseOrder, _
+                 SilaDeskMode.SaleQuotation, SilaDeskMode.SupplyOrder, _
+                 SilaDeskMode.StockTransfer, SilaDeskMode.StockIssue, _
+                 SilaDeskMode.StockReceipt, SilaDeskMode.StockOpening, _
+                 SilaDeskMode.Journal, SilaDeskMode.CurrencyPurchase, _
+                 SilaDeskMode.Voucher, SilaDeskMode.StockCount, _
+                 SilaDeskMode.CashSettlement, SilaDeskMode.CardSettlement, _
+                 SilaDeskMode.CurrencySale
                 Return True
             Case Else
                 Return False
@@ -233,9 +233,9 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' stock-count create check passes and a key exists. An administrator without
     ''' inventory.countmemo.create still cannot approve a stock count.
     ''' </summary>
-    Public Function CanApprove(ByVal mode As VelratoDeskMode) As Boolean
+    Public Function CanApprove(ByVal mode As SilaDeskMode) As Boolean
         If _snapshot Is Nothing OrElse Not TakesApprove(mode) Then Return False
-        If mode = VelratoDeskMode.StockCount AndAlso _
+        If mode = SilaDeskMode.StockCount AndAlso _
            Not _snapshot.Can("inventory.countmemo.create") Then Return False
         Dim key As String = SnapshotApproveKey(mode)
         If String.IsNullOrEmpty(key) Then Return False
@@ -246,59 +246,59 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' <summary>
     ''' Reads _snapshot without a null check. Books checks it before calling.
     ''' </summary>
-    Private Function HasKindRight(ByVal mode As VelratoDeskMode) As Boolean
+    Private Function HasKindRight(ByVal mode As SilaDeskMode) As Boolean
         Select Case mode
             ' Sale, sale return and purchase invoice test "access" on fixed kinds 1, 3 and 2
             ' rather than EngineKind. The other document modes test "create".
-            Case VelratoDeskMode.Sale
+            Case SilaDeskMode.Sale
                 Return _snapshot.Can(VelratoPermissionCatalog.DocumentPermissionKey(1L, "access"))
-            Case VelratoDeskMode.SaleReturn
+            Case SilaDeskMode.SaleReturn
                 Return _snapshot.Can(VelratoPermissionCatalog.DocumentPermissionKey(3L, "access"))
-            Case VelratoDeskMode.PurchaseInvoice
+            Case SilaDeskMode.PurchaseInvoice
                 Return _snapshot.Can(VelratoPermissionCatalog.DocumentPermissionKey(2L, "access"))
-            Case VelratoDeskMode.Collection, VelratoDeskMode.Payment, _
-                 VelratoDeskMode.Transfer
+            Case SilaDeskMode.Collection, SilaDeskMode.Payment, _
+                 SilaDeskMode.Transfer
                 ' Receipts need both create and approve on the same kind. A user who can only
                 ' create sees no books.
                 Dim _K As Integer = EngineKind(mode)
                 Return _snapshot.Can(VelratoPermissionCatalog.ReceiptPermissionKey(_K, "create")) AndAlso _
                        _snapshot.Can(VelratoPermissionCatalog.ReceiptPermissionKey(_K, "approve"))
-            Case VelratoDeskMode.PurchaseReturn, VelratoDeskMode.PurchaseQuotation, _
-                 VelratoDeskMode.PurchaseOrder, VelratoDeskMode.SaleQuotation, _
-                 VelratoDeskMode.SupplyOrder, VelratoDeskMode.StockTransfer, _
-                 VelratoDeskMode.StockIssue, VelratoDeskMode.StockReceipt, _
-                 VelratoDeskMode.StockOpening
+            Case SilaDeskMode.PurchaseReturn, SilaDeskMode.PurchaseQuotation, _
+                 SilaDeskMode.PurchaseOrder, SilaDeskMode.SaleQuotation, _
+                 SilaDeskMode.SupplyOrder, SilaDeskMode.StockTransfer, _
+                 SilaDeskMode.StockIssue, SilaDeskMode.StockReceipt, _
+                 SilaDeskMode.StockOpening
                 If Not _snapshot.Can(VelratoPermissionCatalog.DocumentPermissionKey(EngineKind(mode), "create")) Then Return False
                 ' Supply and purchase orders also need their module access right on top of create.
-                If mode = VelratoDeskMode.SupplyOrder Then Return _snapshot.Can("sales.supplyorder.access")
-                If mode = VelratoDeskMode.PurchaseOrder Then Return _snapshot.Can("purchases.purchaseorder.access")
+                If mode = SilaDeskMode.SupplyOrder Then Return _snapshot.Can("sales.supplyorder.access")
+                If mode = SilaDeskMode.PurchaseOrder Then Return _snapshot.Can("purchases.purchaseorder.access")
                 Return True
-            Case VelratoDeskMode.Journal
+            Case SilaDeskMode.Journal
                 Return _snapshot.Can("accounting.journal.access")
-            Case VelratoDeskMode.CurrencyPurchase
+            Case SilaDeskMode.CurrencyPurchase
                 Return _snapshot.Can(VelratoPermissionCatalog.ReceiptPermissionKey(19L, "create"))
-            Case VelratoDeskMode.CurrencySale
+            Case SilaDeskMode.CurrencySale
                 Return _snapshot.Can(VelratoPermissionCatalog.ReceiptPermissionKey(20L, "create"))
-            Case VelratoDeskMode.Voucher
+            Case SilaDeskMode.Voucher
                 Return _snapshot.Can("accounting.financialtxn.create") AndAlso _
                        _snapshot.Can("accounting.financialtxn.access")
-            Case VelratoDeskMode.StockCount
+            Case SilaDeskMode.StockCount
                 Return _snapshot.Can("inventory.countmemo.create")
-            Case VelratoDeskMode.ItemStocktake
+            Case SilaDeskMode.ItemStocktake
                 Return _snapshot.Can("inventory.count.create")
-            Case VelratoDeskMode.CashSettlement
+            Case SilaDeskMode.CashSettlement
                 ' Settlement modes also need the user to have a box assigned; an id of 0 or less
                 ' means none.
                 Return _snapshot.Can("receipts.cashsettlement.create") AndAlso _snapshot.User.CashBoxId > 0
-            Case VelratoDeskMode.CardSettlement
+            Case SilaDeskMode.CardSettlement
                 Return _snapshot.Can("receipts.cardsettlement.create") AndAlso _snapshot.User.CardBoxId > 0
-            Case VelratoDeskMode.ShiftOpen
+            Case SilaDeskMode.ShiftOpen
                 Return ShiftUser() AndAlso _snapshot.Can("shifts.open.access")
-            Case VelratoDeskMode.ShiftClose
+            Case SilaDeskMode.ShiftClose
                 Return ShiftUser() AndAlso _snapshot.Can("shifts.close.access")
-            Case VelratoDeskMode.CustomerCard
+            Case SilaDeskMode.CustomerCard
                 Return _snapshot.Can("sales.customer.access") OrElse _snapshot.Can("accounting.accounts.access")
-            Case VelratoDeskMode.SupplierCard
+            Case SilaDeskMode.SupplierCard
                 Return _snapshot.Can("purchases.supplier.access") OrElse _snapshot.Can("accounting.accounts.access")
             ' ItemCard, CategoryCard and any other unlisted mode fall here.
             Case Else
@@ -306,13 +306,13 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         End Select
     End Function
 
-    Public Function Books(ByVal mode As VelratoDeskMode) As List(Of VelratoSnapBook)
-        Dim _list As New List(Of VelratoSnapBook)()
+    Public Function Books(ByVal mode As SilaDeskMode) As List(Of SilaSnapBook)
+        Dim _list As New List(Of SilaSnapBook)()
         ' Card modes never use books. A mode without its kind right gets an empty list rather than
         ' an error.
         If _snapshot Is Nothing OrElse IsCardMode(mode) OrElse Not HasKindRight(mode) Then Return _list
         Dim _K As Integer = EngineKind(mode)
-        For Each _B As VelratoSnapBook In _snapshot.Books
+        For Each _B As SilaSnapBook In _snapshot.Books
             If _B.Kind <> _K Then Continue For
             ' Non-receipt modes, Transfer included, skip Hajez, Hotel and DeviceFix books. Receipt
             ' modes keep those books and skip only DriverOnly books.
@@ -323,7 +323,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         Return _list
     End Function
 
-    Public Function FindBook(ByVal sheetId As Long) As VelratoSnapBook
+    Public Function FindBook(ByVal sheetId As Long) As SilaSnapBook
         If _snapshot Is Nothing Then Return Nothing
         Return _snapshot.FindBook(sheetId)
     End Function
@@ -332,23 +332,23 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' A book store of 0 or less falls back to the user's store. Reads _snapshot without a null
     ''' check.
     ''' </summary>
-    Public Function DefaultStoreId(ByVal book As VelratoSnapBook) As Integer
+    Public Function DefaultStoreId(ByVal book As SilaSnapBook) As Integer
         Dim _s As Integer = If(book Is Nothing, 0, book.StoreId)
         If _s <= 0 Then _s = _snapshot.User.StoreId
         Return _s
     End Function
 
-    Public Function StoresFor(ByVal book As VelratoSnapBook) As List(Of VelratoSnapStore)
-        Dim _list As New List(Of VelratoSnapStore)()
+    Public Function StoresFor(ByVal book As SilaSnapBook) As List(Of SilaSnapStore)
+        Dim _list As New List(Of SilaSnapStore)()
         Dim _s As Integer = DefaultStoreId(book)
         Dim _canChange As Boolean = _snapshot.Can("inventory.changestore.access")
-        For Each _st As VelratoSnapStore In _snapshot.Stores
+        For Each _st As SilaSnapStore In _snapshot.Stores
             ' Without inventory.changestore.access, only the default store is listed.
             If _st.Id = _s OrElse _canChange Then _list.Add(_st)
         Next
         ' If the default store is not in the snapshot, a placeholder named by its id is added: id
         ' 7 gives "7". A default of 0 or less leaves the list empty.
-        If _list.Count = 0 AndAlso _s > 0 Then _list.Add(New VelratoSnapStore() With {.Id = _s, .Name = _s.ToString(System.Globalization.CultureInfo.InvariantCulture)})
+        If _list.Count = 0 AndAlso _s > 0 Then _list.Add(New SilaSnapStore() With {.Id = _s, .Name = _s.ToString(System.Globalization.CultureInfo.InvariantCulture)})
         Return _list
     End Function
 
@@ -356,7 +356,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
 
 #Region "Payment choices"
 
-    Private Function CashAllowed(ByVal book As VelratoSnapBook, ByVal mode As VelratoDeskMode) As Boolean
+    Private Function CashAllowed(ByVal book As SilaSnapBook, ByVal mode As SilaDeskMode) As Boolean
         If book Is Nothing OrElse Not _snapshot.Can("sales.cashinvoice.access") OrElse _
            _snapshot.User.CashBoxId <= 0 Then Return False
         ' NaqdyAjel 2 rules out cash, and 1 rules out credit in CreditAllowed. Any other value
@@ -364,17 +364,17 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         Return book.NaqdyAjel <> 2
     End Function
 
-    Private Function CreditAllowed(ByVal book As VelratoSnapBook) As Boolean
+    Private Function CreditAllowed(ByVal book As SilaSnapBook) As Boolean
         If book Is Nothing Then Return False
         Return _snapshot.Can("sales.creditinvoice.access") AndAlso book.NaqdyAjel <> 1
     End Function
 
-    Private Function CardAllowed(ByVal book As VelratoSnapBook) As Boolean
+    Private Function CardAllowed(ByVal book As SilaSnapBook) As Boolean
         ' Card needs everything cash needs plus a card box.
-        Return CashAllowed(book, VelratoDeskMode.Sale) AndAlso _snapshot.User.CardBoxId > 0
+        Return CashAllowed(book, SilaDeskMode.Sale) AndAlso _snapshot.User.CardBoxId > 0
     End Function
 
-    Public Shared Function IsWalkIn(ByVal doc As VelratoDeskDocument) As Boolean
+    Public Shared Function IsWalkIn(ByVal doc As SilaDeskDocument) As Boolean
         ' A document holding only a pending-party ref is not walk-in, even though its AccountId is
         ' 0.
         Return doc.AccountId = 0 AndAlso String.IsNullOrEmpty(doc.AccountRef)
@@ -384,19 +384,19 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' Only Sale and SaleReturn yield choices; every other mode gets an empty list. The keys
     ''' "cash", "card" and "credit" are the stored codes, and the second value is only the caption.
     ''' </summary>
-    Public Function PaymentChoices(ByVal doc As VelratoDeskDocument) As List(Of KeyValuePair(Of String, String))
+    Public Function PaymentChoices(ByVal doc As SilaDeskDocument) As List(Of KeyValuePair(Of String, String))
         Dim _list As New List(Of KeyValuePair(Of String, String))()
-        Dim _book As VelratoSnapBook = FindBook(doc.SheetId)
+        Dim _book As SilaSnapBook = FindBook(doc.SheetId)
         If _book Is Nothing Then Return _list
         ' A sale to an account can only be credit, and a walk-in sale only cash or card.
-        If doc.Mode = VelratoDeskMode.Sale Then
+        If doc.Mode = SilaDeskMode.Sale Then
             If IsWalkIn(doc) Then
                 If CashAllowed(_book, doc.Mode) Then _list.Add(New KeyValuePair(Of String, String)("cash", "نقدي"))
                 If CardAllowed(_book) Then _list.Add(New KeyValuePair(Of String, String)("card", "بطاقة"))
             ElseIf CreditAllowed(_book) Then
                 _list.Add(New KeyValuePair(Of String, String)("credit", "آجل"))
             End If
-        ElseIf doc.Mode = VelratoDeskMode.SaleReturn Then
+        ElseIf doc.Mode = SilaDeskMode.SaleReturn Then
             If IsWalkIn(doc) Then
                 If CashAllowed(_book, doc.Mode) Then _list.Add(New KeyValuePair(Of String, String)("cash", "نقدًا"))
             Else
@@ -408,7 +408,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         Return _list
     End Function
 
-    Public Function CashBoxes(ByVal book As VelratoSnapBook) As List(Of KeyValuePair(Of Long, String))
+    Public Function CashBoxes(ByVal book As SilaSnapBook) As List(Of KeyValuePair(Of Long, String))
         Dim _list As New List(Of KeyValuePair(Of Long, String))()
         If book Is Nothing OrElse _snapshot Is Nothing Then Return _list
         Dim _offer As HashSet(Of Long) = _snapshot.OfferableCashBoxIds(book, False)
@@ -437,7 +437,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' others rank 2.
     ''' </summary>
     Private Function CashSideRank(ByVal accountId As Long) As Integer
-        Dim _a As VelratoSnapAccount = _snapshot.FindAccount(accountId)
+        Dim _a As SilaSnapAccount = _snapshot.FindAccount(accountId)
         If _a Is Nothing Then Return 2
         If (_a.KindMask And 4) <> 0 Then Return 0
         If (_a.KindMask And 24) <> 0 Then Return 1
@@ -454,14 +454,14 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' </summary>
     Public Function AccountName(ByVal accountId As Long) As String
         If accountId = 0 Then Return WalkInName
-        Dim _a As VelratoSnapAccount = _snapshot.FindAccount(accountId)
+        Dim _a As SilaSnapAccount = _snapshot.FindAccount(accountId)
         If _a IsNot Nothing Then Return _a.Name
-        For Each _b As VelratoSnapBookAccount In _snapshot.BookCashAccounts
+        For Each _b As SilaSnapBookAccount In _snapshot.BookCashAccounts
             If _b.AccountId = accountId Then Return _b.Name
         Next
         If _ledgerNames Is Nothing Then
             Dim _map As New Dictionary(Of Long, String)()
-            For Each _l As VelratoSnapLedgerAccount In _snapshot.Ledger
+            For Each _l As SilaSnapLedgerAccount In _snapshot.Ledger
                 ' If ledger ids repeat, the last name wins.
                 _map(_l.Id) = _l.Name
             Next
@@ -469,55 +469,55 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         End If
         Dim _name As String = Nothing
         If _ledgerNames.TryGetValue(accountId, _name) Then Return _name
-        For Each _c As VelratoSnapSideAccount In _snapshot.CurrencyAccounts
+        For Each _c As SilaSnapSideAccount In _snapshot.CurrencyAccounts
             If _c.AccountId = accountId Then Return _c.Name
         Next
         Return accountId.ToString(System.Globalization.CultureInfo.InvariantCulture)
     End Function
 
-    Public Function PartyName(ByVal doc As VelratoDeskDocument) As String
+    Public Function PartyName(ByVal doc As SilaDeskDocument) As String
         ' A pending party is matched by ref before any account id, so an unsaved party shows its
         ' own name.
         If Not String.IsNullOrEmpty(doc.AccountRef) Then
-            For Each _p As VelratoDeskParty In PendingParties()
+            For Each _p As SilaDeskParty In PendingParties()
                 If _p.Ref = doc.AccountRef Then Return _p.Name
             Next
         End If
         Return If(doc.AccountId = 0, String.Empty, AccountName(doc.AccountId))
     End Function
 
-    Private Function PartyAllowed(ByVal mode As VelratoDeskMode,
-                                  ByVal a As VelratoSnapAccount,
-                                  ByVal book As VelratoSnapBook) As Boolean
+    Private Function PartyAllowed(ByVal mode As SilaDeskMode,
+                                  ByVal a As SilaSnapAccount,
+                                  ByVal book As SilaSnapBook) As Boolean
         If a Is Nothing OrElse book Is Nothing Then Return False
         ' Only modes with no account rule are excluded here. For every other mode, showalltree
         ' bypasses the kind mask, the book membership and the parent limits below, even for modes
         ' that would otherwise return False.
         If AccountRule(mode) <> "none" AndAlso ShowsAllAccounts Then Return True
         Select Case mode
-            Case VelratoDeskMode.Sale, VelratoDeskMode.SaleReturn
+            Case SilaDeskMode.Sale, SilaDeskMode.SaleReturn
                 ' Sales pass False and purchase invoices pass True to AccountInBook.
                 Return (a.KindMask And 1) <> 0 AndAlso _snapshot.AccountInBook(a, book, False)
-            Case VelratoDeskMode.PurchaseInvoice
+            Case SilaDeskMode.PurchaseInvoice
                 Return (a.KindMask And 2) <> 0 AndAlso _snapshot.AccountInBook(a, book, True)
-            Case VelratoDeskMode.PurchaseReturn, VelratoDeskMode.PurchaseQuotation, _
-                 VelratoDeskMode.PurchaseOrder
+            Case SilaDeskMode.PurchaseReturn, SilaDeskMode.PurchaseQuotation, _
+                 SilaDeskMode.PurchaseOrder
                 ' When the book sets either tree parent, only direct children of those parents
                 ' qualify, and the kind mask is ignored.
                 If book.FatoraTree1 > 0 OrElse book.FatoraTree2 > 0 Then _
                     Return a.ParentId = book.FatoraTree1 OrElse a.ParentId = book.FatoraTree2
                 Return (a.KindMask And 2) <> 0
-            Case VelratoDeskMode.SaleQuotation, VelratoDeskMode.SupplyOrder
+            Case SilaDeskMode.SaleQuotation, SilaDeskMode.SupplyOrder
                 If book.FatoraTree1 > 0 OrElse book.FatoraTree2 > 0 Then _
                     Return a.ParentId = book.FatoraTree1 OrElse a.ParentId = book.FatoraTree2
                 Return (a.KindMask And 1) <> 0
-            Case VelratoDeskMode.StockIssue, VelratoDeskMode.StockReceipt
+            Case SilaDeskMode.StockIssue, SilaDeskMode.StockReceipt
                 If book.FatoraTree1 > 0 OrElse book.FatoraTree2 > 0 Then _
                     Return a.ParentId = book.FatoraTree1 OrElse a.ParentId = book.FatoraTree2
                 Return (a.KindMask And 3) <> 0
-            Case VelratoDeskMode.Collection, VelratoDeskMode.Transfer
+            Case SilaDeskMode.Collection, SilaDeskMode.Transfer
                 Return ReceiptAccountAllowed(a, book)
-            Case VelratoDeskMode.Payment
+            Case SilaDeskMode.Payment
                 Return PaymentAccountAllowed(a, book)
             ' Journal, currency, voucher and other modes list no snapshot accounts unless
             ' showalltree applies.
@@ -536,20 +536,20 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' Ledger accounts are offered only where the book sets no parent limit for the mode. Sales and
     ''' purchases never get them without showalltree.
     ''' </summary>
-    Private Function LedgerPartyAllowed(ByVal mode As VelratoDeskMode,
-                                        ByVal book As VelratoSnapBook) As Boolean
+    Private Function LedgerPartyAllowed(ByVal mode As SilaDeskMode,
+                                        ByVal book As SilaSnapBook) As Boolean
         If book Is Nothing OrElse AccountRule(mode) = "none" Then Return False
         If ShowsAllAccounts Then Return True
-        If mode = VelratoDeskMode.Payment Then Return book.EsalParentMa <= 0
-        If mode = VelratoDeskMode.Collection OrElse mode = VelratoDeskMode.Transfer Then
+        If mode = SilaDeskMode.Payment Then Return book.EsalParentMa <= 0
+        If mode = SilaDeskMode.Collection OrElse mode = SilaDeskMode.Transfer Then
             Return book.EsalParentDa <= 0
         End If
-        Return (mode = VelratoDeskMode.StockIssue OrElse mode = VelratoDeskMode.StockReceipt) AndAlso _
+        Return (mode = SilaDeskMode.StockIssue OrElse mode = SilaDeskMode.StockReceipt) AndAlso _
                book.FatoraTree1 <= 0 AndAlso book.FatoraTree2 <= 0
     End Function
 
-    Private Function PaymentAccountAllowed(ByVal a As VelratoSnapAccount,
-                                           ByVal book As VelratoSnapBook) As Boolean
+    Private Function PaymentAccountAllowed(ByVal a As SilaSnapAccount,
+                                           ByVal book As SilaSnapBook) As Boolean
         ' With no payment parent set, any account qualifies. The second parent counts only when it
         ' is above 0.
         If book.EsalParentMa <= 0 OrElse _snapshot.Can("accounting.showalltree.access") Then Return True
@@ -564,15 +564,15 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' against accounts.
     ''' </summary>
     Public Function FindParties(ByVal text As String,
-                                ByVal doc As VelratoDeskDocument,
-                                ByVal limit As Integer) As List(Of VelratoDeskParty)
-        Dim _list As New List(Of VelratoDeskParty)()
-        Dim _book As VelratoSnapBook = FindBook(doc.SheetId)
+                                ByVal doc As SilaDeskDocument,
+                                ByVal limit As Integer) As List(Of SilaDeskParty)
+        Dim _list As New List(Of SilaDeskParty)()
+        Dim _book As SilaSnapBook = FindBook(doc.SheetId)
         If _book Is Nothing OrElse AccountRule(doc.Mode) = "none" Then Return _list
         ' The query is folded the same way as the searched text, then split on spaces. Every word
         ' must occur as an ordinal substring.
         Dim _words As String() = VelratoOfflineSnapshot.Fold(text).Split(New Char() {" "c}, System.StringSplitOptions.RemoveEmptyEntries)
-        For Each _p As VelratoDeskParty In PendingParties()
+        For Each _p As SilaDeskParty In PendingParties()
             If Not PendingPartyFits(doc.Mode, _p) Then Continue For
             ' Pending parties are searched by name and mobile only. Accounts also match on number,
             ' and ledger entries on name and number.
@@ -582,19 +582,19 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
             End If
         Next
         Dim _seen As New HashSet(Of Long)()
-        For Each _a As VelratoSnapAccount In _snapshot.Accounts
+        For Each _a As SilaSnapAccount In _snapshot.Accounts
             If PartyAllowed(doc.Mode, _a, _book) AndAlso _
                (_words.Length <= 0 OrElse MatchesWords(_words, _a.Name & " " & _a.Number & " " & _a.Mobile)) Then
                 _seen.Add(_a.Id)
-                _list.Add(New VelratoDeskParty() With {.Id = _a.Id, .Name = _a.Name, .Number = _a.Number, .Mobile = _a.Mobile})
+                _list.Add(New SilaDeskParty() With {.Id = _a.Id, .Name = _a.Name, .Number = _a.Number, .Mobile = _a.Mobile})
                 If _list.Count >= limit Then Return _list
             End If
         Next
         If LedgerPartyAllowed(doc.Mode, _book) Then
-            For Each _l As VelratoSnapLedgerAccount In _snapshot.Ledger
+            For Each _l As SilaSnapLedgerAccount In _snapshot.Ledger
                 If _seen.Contains(_l.Id) OrElse _snapshot.FindAccount(_l.Id) IsNot Nothing Then Continue For
                 If _words.Length <= 0 OrElse MatchesWords(_words, _l.Name & " " & _l.Number) Then
-                    _list.Add(New VelratoDeskParty() With {.Id = _l.Id, .Name = _l.Name, .Number = _l.Number})
+                    _list.Add(New SilaDeskParty() With {.Id = _l.Id, .Name = _l.Name, .Number = _l.Number})
                     If _list.Count >= limit Then Exit For
                 End If
             Next
@@ -615,8 +615,8 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' Always returns the same list instance, so additions by callers persist for later searches
     ''' and PartyName.
     ''' </summary>
-    Public Function PendingParties() As List(Of VelratoDeskParty)
-        If _pendingParties Is Nothing Then _pendingParties = New List(Of VelratoDeskParty)()
+    Public Function PendingParties() As List(Of SilaDeskParty)
+        If _pendingParties Is Nothing Then _pendingParties = New List(Of SilaDeskParty)()
         Return _pendingParties
     End Function
 

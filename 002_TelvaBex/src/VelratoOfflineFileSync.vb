@@ -73,8 +73,8 @@ Public NotInheritable Class VelratoOfflineFileSync
     ''' MaxEntries (truncates, Truncated=True, NextSeq tells the next call).
     ''' The body is written to a .tmp sibling and then moved or replaced
     ''' onto the target name.</summary>
-    Public Shared Function Export(store As VelratoOfflineStore, targetFolder As String, Optional options As VelratoOfflineFileExportOptions = Nothing) As VelratoOfflineFileExportResult
-        Dim result As New VelratoOfflineFileExportResult
+    Public Shared Function Export(store As VelratoOfflineStore, targetFolder As String, Optional options As VelratoOfflineFileExportOptions = Nothing) As SilaOfflineFileExportResult
+        Dim result As New SilaOfflineFileExportResult
         Dim opts As VelratoOfflineFileExportOptions = (If(options, New VelratoOfflineFileExportOptions))
         Dim tmp As String = Nothing
         Try
@@ -87,12 +87,12 @@ Public NotInheritable Class VelratoOfflineFileSync
                 result.Status = "folder_missing"
                 Return result
             End If
-            Dim dev As VelratoOfflineDeviceInfo = store.Device
-            Dim refs As New List(Of VelratoOfflineStateInfo)
+            Dim dev As SilaOfflineDeviceInfo = store.Device
+            Dim refs As New List(Of SilaOfflineStateInfo)
             ' Clamped to 1..DefaultMaxEntries. For example, 0 becomes 1 and 100000 becomes
             ' 50000.
             Dim maxEntries As Integer = Math.Max(1, Math.Min(opts.MaxEntries, DefaultMaxEntries))
-            For Each rq As VelratoOfflineStateInfo In store.ListStates()
+            For Each rq As SilaOfflineStateInfo In store.ListStates()
                 ' With SinceSeq set, entries from that seq on are taken, including done ones.
                 ' Without it only entries not yet done are taken, which can leave gaps between
                 ' seqs. The import accepts gaps but refuses the file unless seqs strictly
@@ -137,12 +137,12 @@ Public NotInheritable Class VelratoOfflineFileSync
                     FaultPoint(opts, "export.begin")
                     WriteHashed(fs, sha, header, header.Length)
                     written += header.Length
-                    For Each rq As VelratoOfflineStateInfo In refs
-                        Dim stored As VelratoOfflineStoredEntry = store.ReadEntry(rq.Seq)
+                    For Each rq As SilaOfflineStateInfo In refs
+                        Dim stored As SilaOfflineStoredEntry = store.ReadEntry(rq.Seq)
                         If stored Is Nothing Then Throw New InvalidDataException("entry_unreadable")
                         ' Each record is its own single-entry envelope. The import requires
                         ' exactly one entry per record, with the record's seq.
-                        Dim sof As Byte() = store.Export(New VelratoOfflineEntry() {stored.Entry})
+                        Dim sof As Byte() = store.Export(New SilaOfflineEntry() {stored.Entry})
                         ' The export uses the default limit. An importer configured with a
                         ' lower MaxEntryBytes refuses the whole file with entry_too_large.
                         If sof.Length > DefaultMaxEntryBytes Then Throw New InvalidDataException("entry_too_large")
@@ -161,7 +161,7 @@ Public NotInheritable Class VelratoOfflineFileSync
                     Dim digestHex As String = VelratoOfflineCrypto.ToHex(sha.Hash)
                     '  The trailer carries the digest of header + records and
                     '  is sealed like any other entry of this device.
-                    Dim trailerSof As Byte() = store.Export(New VelratoOfflineEntry() {
+                    Dim trailerSof As Byte() = store.Export(New SilaOfflineEntry() {
                         BuildTrailerEntry(dev.DeviceCode, refs.Count, firstSeq, lastSeq, digestHex, createdUtc)})
                     Dim th As Byte() = New Byte(TrailerHeaderLength - 1) {}
                     Buffer.BlockCopy(TrailerMagic, 0, th, 0, 4)
@@ -275,7 +275,7 @@ Public NotInheritable Class VelratoOfflineFileSync
     End Function
 
     Private Shared Function BuildTrailerEntry(deviceCode As String, count As Integer, first As Long, last As Long,
-                                              digestHex As String, createdUtc As DateTime) As VelratoOfflineEntry
+                                              digestHex As String, createdUtc As DateTime) As SilaOfflineEntry
         Dim facts As New JObject()
         facts("count") = New JValue(CLng(count))
         facts("first") = New JValue(first)
@@ -286,7 +286,7 @@ Public NotInheritable Class VelratoOfflineFileSync
         Dim captured As DateTime = VelratoOfflineSeal.TruncateToSecond(createdUtc)
         ' Seq and Ref are derived from count, not from a queue seq. CheckTrailer looks only at
         ' kind, device and the payload facts.
-        Dim entry As New VelratoOfflineEntry() With {
+        Dim entry As New SilaOfflineEntry() With {
             .Version = 1, .Seq = count,
             .Ref = count.ToString(CultureInfo.InvariantCulture) & "-" & deviceCode,
             .Device = deviceCode, .Kind = TrailerKind}
@@ -310,7 +310,7 @@ Public NotInheritable Class VelratoOfflineFileSync
     '  IMPORT
     '-------------------------------------------------------------------
 
-    Private Shared Function Refuse(result As VelratoOfflineFileImportResult, code As String) As VelratoOfflineFileImportResult
+    Private Shared Function Refuse(result As SilaOfflineFileImportResult, code As String) As SilaOfflineFileImportResult
         result.Status = "refused"
         result.Code = code
         Return result
@@ -320,26 +320,26 @@ Public NotInheritable Class VelratoOfflineFileSync
     ''' user who may manage the sync center.</summary>
     Public Shared Function Import(connectionString As String, filePath As String,
                                   actorUserNo As Long,
-                                  Optional options As VelratoOfflineFileImportOptions = Nothing) As VelratoOfflineFileImportResult
+                                  Optional options As SilaOfflineFileImportOptions = Nothing) As SilaOfflineFileImportResult
         Return ImportCore(connectionString, filePath, actorUserNo, options, False)
     End Function
 
     ''' <summary>Service import (mailbox relay): no user in the service,
     ''' the import runs as the mailbox actor.</summary>
     Friend Shared Function ImportAsService(connectionString As String, filePath As String,
-                                           Optional options As VelratoOfflineFileImportOptions = Nothing) As VelratoOfflineFileImportResult
+                                           Optional options As SilaOfflineFileImportOptions = Nothing) As SilaOfflineFileImportResult
         ' Without options the service does not process after importing. Options that are
         ' supplied are used as they are.
-        Dim opts As VelratoOfflineFileImportOptions = If(options, New VelratoOfflineFileImportOptions() With {.ProcessAfter = False})
+        Dim opts As SilaOfflineFileImportOptions = If(options, New SilaOfflineFileImportOptions() With {.ProcessAfter = False})
         Return ImportCore(connectionString, filePath, MailboxActorNo, opts, True)
     End Function
 
     Private Shared Function ImportCore(connectionString As String, filePath As String,
                                        actorUserNo As Long,
-                                       options As VelratoOfflineFileImportOptions,
-                                       asService As Boolean) As VelratoOfflineFileImportResult
-        Dim result As New VelratoOfflineFileImportResult
-        Dim opts As VelratoOfflineFileImportOptions = (If(options, New VelratoOfflineFileImportOptions))
+                                       options As SilaOfflineFileImportOptions,
+                                       asService As Boolean) As SilaOfflineFileImportResult
+        Dim result As New SilaOfflineFileImportResult
+        Dim opts As SilaOfflineFileImportOptions = (If(options, New SilaOfflineFileImportOptions))
         Try
             result.FileName = SafeFileName(filePath)
             If Not asService Then
@@ -428,7 +428,7 @@ Public NotInheritable Class VelratoOfflineFileSync
         Return If(code >= 100, code.ToString(CultureInfo.InvariantCulture), code.ToString("00", CultureInfo.InvariantCulture))
     End Function
 
-    Private Shared Function ParseHeader(h As Byte(), opts As VelratoOfflineFileImportOptions, ByRef parsed As FileHeader) As String
+    Private Shared Function ParseHeader(h As Byte(), opts As SilaOfflineFileImportOptions, ByRef parsed As FileHeader) As String
         parsed = Nothing
         For i As Integer = 0 To 7
             If h(i) <> FileMagic(i) Then Return "bad_magic"
@@ -506,8 +506,8 @@ Public NotInheritable Class VelratoOfflineFileSync
 
     Private Shared Function ImportStream(connectionString As String, fs As FileStream,
                                          size As Long, actor As Long,
-                                         opts As VelratoOfflineFileImportOptions,
-                                         result As VelratoOfflineFileImportResult) As VelratoOfflineFileImportResult
+                                         opts As SilaOfflineFileImportOptions,
+                                         result As SilaOfflineFileImportResult) As SilaOfflineFileImportResult
         Dim headerBytes As Byte() = New Byte(HeaderLength - 1) {}
         If Not ReadExact(fs, headerBytes, HeaderLength) Then Return Refuse(result, "file_truncated")
         Dim hdr As FileHeader = Nothing
@@ -593,7 +593,7 @@ Public NotInheritable Class VelratoOfflineFileSync
         ' before this point are not audited, because no connection exists yet.
         Using conn As New SqlConnection(connectionString)
             conn.Open()
-            If Not VelratoWebRepository.Ready(conn, Nothing) Then
+            If Not SilaWebRepository.Ready(conn, Nothing) Then
                 Return Refuse(result, "not_ready")
             End If
             If Not VelratoWebRequests.DesktopSwitchOn(conn, Nothing) Then
@@ -677,7 +677,7 @@ Public NotInheritable Class VelratoOfflineFileSync
                         stopCode = "file_unreadable"
                         Exit For
                     End If
-                    Dim entry As VelratoOfflineEntry = Nothing
+                    Dim entry As SilaOfflineEntry = Nothing
                     entryResult.Code = VerifyRecord(body, companyPrivate, signKey, hdr, rec, entry)
                     If entryResult.Code <> String.Empty Then
                         If entry IsNot Nothing Then
@@ -807,13 +807,13 @@ Public NotInheritable Class VelratoOfflineFileSync
     ''' device with the record's seq.</summary>
     Private Shared Function VerifyRecord(envelopeBytes As Byte(), companyPrivate As String, signKey As String,
                                          hdr As FileHeader, rec As RecordRef,
-                                         ByRef entry As VelratoOfflineEntry) As String
+                                         ByRef entry As SilaOfflineEntry) As String
         entry = Nothing
-        Dim opened As VelratoOfflineEnvelopeResult = VelratoOfflineStore.ReadEnvelope(envelopeBytes, companyPrivate, signKey)
+        Dim opened As SilaOfflineEnvelopeResult = VelratoOfflineStore.ReadEnvelope(envelopeBytes, companyPrivate, signKey)
         Select Case opened.Status
             Case VelratoOfflineEnvelopeStatus.Ok
                 If opened.Entries.Count <> 1 Then Return "entry_format"
-                Dim candidate As VelratoOfflineEntry = opened.Entries(0)
+                Dim candidate As SilaOfflineEntry = opened.Entries(0)
                 ' Device and seq inside the signed entry must match the header and the record
                 ' header, so a record cannot be moved to another slot or file.
                 If candidate.Device <> hdr.DeviceCode Then Return "entry_device_mismatch"
@@ -835,14 +835,14 @@ Public NotInheritable Class VelratoOfflineFileSync
     '  Audit + Post-Import
     '-------------------------------------------------------------------
 
-    Private Shared Function RefuseAudited(c As SqlConnection, actor As Long, result As VelratoOfflineFileImportResult,
-                                          hdr As FileHeader, code As String) As VelratoOfflineFileImportResult
+    Private Shared Function RefuseAudited(c As SqlConnection, actor As Long, result As SilaOfflineFileImportResult,
+                                          hdr As FileHeader, code As String) As SilaOfflineFileImportResult
         Refuse(result, code)
         WriteAudit(c, actor, result, hdr, "desktop.file.refused")
         Return result
     End Function
 
-    Private Shared Sub WriteAudit(c As SqlConnection, actor As Long, result As VelratoOfflineFileImportResult,
+    Private Shared Sub WriteAudit(c As SqlConnection, actor As Long, result As SilaOfflineFileImportResult,
                                   hdr As FileHeader, action As String)
         ' A failed audit insert is swallowed so the import result stays as computed. Non-SQL
         ' exceptions still leave this method.
@@ -875,7 +875,7 @@ Public NotInheritable Class VelratoOfflineFileSync
 
     ''' <summary>Processes the received entries right away unless called
     ''' on the UI thread.</summary>
-    Private Shared Sub ProcessAfterImport(connectionString As String, result As VelratoOfflineFileImportResult,
+    Private Shared Sub ProcessAfterImport(connectionString As String, result As SilaOfflineFileImportResult,
                                           deviceCode As String, token As CancellationToken)
         ' On a Windows Forms synchronization context nothing is processed, and the result
         ' reports skipped_ui_thread.

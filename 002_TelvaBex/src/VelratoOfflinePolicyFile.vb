@@ -64,30 +64,30 @@ Public NotInheritable Class VelratoOfflinePolicyFile
     End Function
 
     '# Convenience for the sign-in consumers: a policy (absent => 0 => "no hardcoded ceiling").
-    Public Shared Function ReadSignInPolicy(ByVal store As VelratoOfflineStore) As VelratoOfflineSignInPolicy
+    Public Shared Function ReadSignInPolicy(ByVal store As VelratoOfflineStore) As SilaOfflineSignInPolicy
         Dim policy = Read(store)
         ' No readable policy gives 0, so no ceiling applies.
-        Return New VelratoOfflineSignInPolicy With {.MaxDays = If(policy Is Nothing, 0, policy.MaxDays)}
+        Return New SilaOfflineSignInPolicy With {.MaxDays = If(policy Is Nothing, 0, policy.MaxDays)}
     End Function
 
     '# With several companies and none preselected, the effective ceiling is the smallest positive one.
-    Public Shared Function ReadSignInPolicy(ByVal rootFolder As String, ByVal companies As VelratoOfflineCompanyList,
-                                            ByVal preselectCompanyKey As String, Optional ByVal machineHash As String = Nothing) As VelratoOfflineSignInPolicy
-        If companies Is Nothing OrElse companies.Companies.Count = 0 Then Return New VelratoOfflineSignInPolicy
+    Public Shared Function ReadSignInPolicy(ByVal rootFolder As String, ByVal companies As SilaOfflineCompanyList,
+                                            ByVal preselectCompanyKey As String, Optional ByVal machineHash As String = Nothing) As SilaOfflineSignInPolicy
+        If companies Is Nothing OrElse companies.Companies.Count = 0 Then Return New SilaOfflineSignInPolicy
         ' A preselected key is used directly, even when it is not in the list.
         If Not String.IsNullOrEmpty(preselectCompanyKey) Then Return ReadSignInPolicy(rootFolder, preselectCompanyKey, machineHash)
         If companies.Companies.Count = 1 Then Return ReadSignInPolicy(rootFolder, companies.Companies(0).CompanyKey, machineHash)
         Dim effective As Integer = 0
-        For Each company As VelratoOfflineCompanyCard In companies.Companies
+        For Each company As SilaOfflineCompanyCard In companies.Companies
             Dim days As Integer = ReadSignInPolicy(rootFolder, company.CompanyKey, machineHash).MaxDays
             ' 0 means no ceiling and is skipped. Caps 30, 0 and 7 give 7; all zero gives 0.
             If days > 0 AndAlso (effective = 0 OrElse days < effective) Then effective = days
         Next
-        Return New VelratoOfflineSignInPolicy With {.MaxDays = effective}
+        Return New SilaOfflineSignInPolicy With {.MaxDays = effective}
     End Function
 
     '# Returns an empty policy when the store cannot be opened or read.
-    Public Shared Function ReadSignInPolicy(ByVal rootFolder As String, ByVal companyKey As String, Optional ByVal machineHash As String = Nothing) As VelratoOfflineSignInPolicy
+    Public Shared Function ReadSignInPolicy(ByVal rootFolder As String, ByVal companyKey As String, Optional ByVal machineHash As String = Nothing) As SilaOfflineSignInPolicy
         Dim openError As String = String.Empty
         Try
             ' With no machine hash TryOpenStore is used, otherwise OpenStoreAnyState. If the
@@ -99,7 +99,7 @@ Public NotInheritable Class VelratoOfflinePolicyFile
             End Using
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
             ' Open or read failures give an empty policy; openError is not reported.
-            Return New VelratoOfflineSignInPolicy
+            Return New SilaOfflineSignInPolicy
         End Try
     End Function
 

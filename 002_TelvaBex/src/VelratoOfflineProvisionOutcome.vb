@@ -6,6 +6,6 @@ Public NotInheritable Class VelratoOfflineProvisionOutcome
     Public Property DeviceCode As String = String.Empty
     Public Property Message As String = String.Empty
     Public Property DeviceName As String
-    Public Property Users As VelratoOfflineUserPrepareResult
+    Public Property Users As SilaOfflineUserPrepareResult
 
 End Class

@@ -13,7 +13,7 @@ Public NotInheritable Class VelratoOfflineRunnerStatus
     Public Property MirrorWritten As Integer
     Public Property Message As String = String.Empty
     Public Property ReferenceResult As String = String.Empty
-    Public Property Users As VelratoOfflineUserPrepareResult
+    Public Property Users As SilaOfflineUserPrepareResult
     Public Property UsersResult As String = String.Empty
     ''' <summary>
     ''' The list reference is fixed, but entries are added to it.

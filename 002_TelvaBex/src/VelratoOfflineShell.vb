@@ -313,22 +313,22 @@ Public NotInheritable Class VelratoOfflineShell
         End Try
         ' Administrators always open under the fixed name "Administrator", whatever UserDr holds.
         If VelratoOfflineActor.IsVelratoAdministrator(userNo) Then userName = "Administrator"
-        Dim session As VelratoOfflineSession = BuildSession(VelratoOfflineStore.DefaultRoot(), VelratoOfflineDesk.CurrentCompanyKey(), userNo, userName)
+        Dim session As SilaOfflineSession = BuildSession(VelratoOfflineStore.DefaultRoot(), VelratoOfflineDesk.CurrentCompanyKey(), userNo, userName)
         If session IsNot Nothing Then VelratoOfflineDesk.OpenDesk(session)
     End Sub
-    Public Shared Function BuildSession(rootFolder As String, companyKey As String, userNo As Long, userName As String) As VelratoOfflineSession
+    Public Shared Function BuildSession(rootFolder As String, companyKey As String, userNo As Long, userName As String) As SilaOfflineSession
         If Not VelratoOfflineActor.IsKnownActor(userNo) Then Return Nothing
         Dim reason As String = String.Empty
         Using store As VelratoOfflineStore = VelratoOfflineDesk.TryOpenStore(rootFolder, companyKey, reason)
             ' The open failure reason is discarded, so callers only see Nothing.
             If store Is Nothing Then Return Nothing
-            Dim company As VelratoOfflineCompanyCard = VelratoOfflineLogin.TryReadCompanyCard(store)
+            Dim company As SilaOfflineCompanyCard = VelratoOfflineLogin.TryReadCompanyCard(store)
             ' A store without a company card still gives a session, with a card holding only the
             ' key.
-            If company Is Nothing Then company = New VelratoOfflineCompanyCard() With {.CompanyKey = companyKey}
+            If company Is Nothing Then company = New SilaOfflineCompanyCard() With {.CompanyKey = companyKey}
             ' The session is built inside the Using block so DeviceCode is read before the store
             ' is disposed.
-            Return New VelratoOfflineSession() With {
+            Return New SilaOfflineSession() With {
                 .UserNo = userNo,
                 .UserName = If(userName, String.Empty),
                 .Company = company,
@@ -345,9 +345,9 @@ Public NotInheritable Class VelratoOfflineShell
             reason = "arguments"
             Return Nothing
         End If
-        Dim opened As VelratoOfflineOpenResult = VelratoOfflineStore.Open(rootFolder, companyKey, machineHash,
+        Dim opened As SilaOfflineOpenResult = VelratoOfflineStore.Open(rootFolder, companyKey, machineHash,
             Function() DateTime.UtcNow,
-            New VelratoOfflineStoreOptions() With {.MutexWaitMs = 3000})
+            New SilaOfflineStoreOptions() With {.MutexWaitMs = 3000})
         ' Open waits up to 3000 ms for the store mutex. Any non-Ok status, a timeout included,
         ' becomes the reason by its enum name.
         If opened.Status <> VelratoOfflineOpenStatus.Ok Then
@@ -452,7 +452,7 @@ Public NotInheritable Class VelratoOfflineShell
         Using store As VelratoOfflineStore = OpenStoreAnyState(rootFolder, companyKey, machineHash, reason)
             If store Is Nothing Then Return "store"
             If Not store.IsProvisioned Then Return "none"
-            For Each row As VelratoOfflineStateInfo In store.ListStates()
+            For Each row As SilaOfflineStateInfo In store.ListStates()
                 If row.State = "pending" Then Return "waiting"
             Next
             ' The folder path is copied out so the reference removal and the move run after the

@@ -48,25 +48,25 @@ Public NotInheritable Class VelratoOfflineSnapshot
     ''' <summary>The server's "now" at the same instant.</summary>
     Public ServerUtc As DateTime
 
-    Public User As New VelratoSnapUser()
-    Public Settings As New VelratoSnapSettings()
-    Public Company As New VelratoSnapCompany()
-    Public Kitchen As New VelratoSnapKitchen()
+    Public User As New SilaSnapUser()
+    Public Settings As New SilaSnapSettings()
+    Public Company As New SilaSnapCompany()
+    Public Kitchen As New SilaSnapKitchen()
     ''' <summary>Capability flags the user held when the snapshot was built.</summary>
     Public Capabilities As New HashSet(Of String)(StringComparer.Ordinal)
 
-    Public Books As New List(Of VelratoSnapBook)()
-    Public Currencies As New List(Of VelratoSnapCurrency)()
-    Public Stores As New List(Of VelratoSnapStore)()
-    Public Items As New List(Of VelratoSnapItem)()
-    Public Accounts As New List(Of VelratoSnapAccount)()
-    Public BookCashAccounts As New List(Of VelratoSnapBookAccount)()
-    Public Ledger As New List(Of VelratoSnapLedgerAccount)()
-    Public Categories As New List(Of VelratoSnapCategory)()
-    Public CurrencyAccounts As New List(Of VelratoSnapSideAccount)()
+    Public Books As New List(Of SilaSnapBook)()
+    Public Currencies As New List(Of SilaSnapCurrency)()
+    Public Stores As New List(Of SilaSnapStore)()
+    Public Items As New List(Of SilaSnapItem)()
+    Public Accounts As New List(Of SilaSnapAccount)()
+    Public BookCashAccounts As New List(Of SilaSnapBookAccount)()
+    Public Ledger As New List(Of SilaSnapLedgerAccount)()
+    Public Categories As New List(Of SilaSnapCategory)()
+    Public CurrencyAccounts As New List(Of SilaSnapSideAccount)()
     Public BookGroups As New Dictionary(Of Long, HashSet(Of Long))()
     ''' <summary>Print layouts carried for this user.</summary>
-    Public Layouts As New List(Of VelratoSnapLayout)()
+    Public Layouts As New List(Of SilaSnapLayout)()
     ''' <summary>
     ''' Keyed by sheet id: the items a scoped book offers.
     ''' </summary>
@@ -74,7 +74,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
     ''' <summary>Stock at capture time, keyed by <see cref="StockKey"/>.</summary>
     Public Stock As New Dictionary(Of Long, Decimal)()
 
-    Public LastSales As New Dictionary(Of String, VelratoSnapLastSale)(StringComparer.Ordinal)
+    Public LastSales As New Dictionary(Of String, SilaSnapLastSale)(StringComparer.Ordinal)
     ''' <summary>
     ''' Customers whose sale history was carried. Any other customer gets False from
     ''' TryLastSale.
@@ -86,7 +86,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
     Public LastSalesCarried As Boolean
 
     ''' <summary>His purchase history, newest price per item and currency.</summary>
-    Public LastPurchases As New Dictionary(Of String, VelratoSnapLastPurchase)(StringComparer.Ordinal)
+    Public LastPurchases As New Dictionary(Of String, SilaSnapLastPurchase)(StringComparer.Ordinal)
     ''' <summary>Whether the purchase history was carried at all.</summary>
     Public LastPurchasesCarried As Boolean
     ''' <summary>The list was capped by the operator's own setting, so it holds only the items he buys.</summary>
@@ -108,7 +108,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
     ''' <summary>Whether the open-shift record was carried.</summary>
     Public ShiftCarried As Boolean
     ''' <summary>The shift he held open with the server, identity only, or nothing.</summary>
-    Public OpenShift As VelratoSnapShift
+    Public OpenShift As SilaSnapShift
     Public ExpiryCarried As Boolean
     Public ExpiryEnabled As Boolean
     ''' <summary>Whether the dated stock batches below were carried at all.</summary>
@@ -129,13 +129,13 @@ Public NotInheritable Class VelratoOfflineSnapshot
     ' ----------------------------------------------------------------------
     '  Lookups
     ' ----------------------------------------------------------------------
-    Private _itemById As Dictionary(Of Integer, VelratoSnapItem)
+    Private _itemById As Dictionary(Of Integer, SilaSnapItem)
     ''' <summary>
     ''' Ordinal, so barcode case counts.
     ''' </summary>
-    Private _barcode As Dictionary(Of String, VelratoOfflineBarcodeHit)
-    Private _accountById As Dictionary(Of Long, VelratoSnapAccount)
-    Private _currencyById As Dictionary(Of Integer, VelratoSnapCurrency)
+    Private _barcode As Dictionary(Of String, SilaOfflineBarcodeHit)
+    Private _accountById As Dictionary(Of Long, SilaSnapAccount)
+    Private _currencyById As Dictionary(Of Integer, SilaSnapCurrency)
     ''' <summary>
     ''' Folded search text, one entry per item at the same index as in Items, built on the first
     ''' search.
@@ -172,21 +172,21 @@ Public NotInheritable Class VelratoOfflineSnapshot
         _serialOwner = Nothing
 
         ' When an item id repeats, the last item wins.
-        _itemById = New Dictionary(Of Integer, VelratoSnapItem)(Items.Count)
-        _barcode = New Dictionary(Of String, VelratoOfflineBarcodeHit)(Items.Count * 2, StringComparer.Ordinal)
+        _itemById = New Dictionary(Of Integer, SilaSnapItem)(Items.Count)
+        _barcode = New Dictionary(Of String, SilaOfflineBarcodeHit)(Items.Count * 2, StringComparer.Ordinal)
         For Each it In Items
             _itemById(it.Id) = it
             For Each b In it.Barcodes
                 ' A barcode shared by two items keeps the first item in Items order. The
                 ' lookup is ordinal, so barcodes are case sensitive.
-                If Not _barcode.ContainsKey(b.Code) Then _barcode(b.Code) = New VelratoOfflineBarcodeHit() With {.Item = it, .UnitId = b.UnitId}
+                If Not _barcode.ContainsKey(b.Code) Then _barcode(b.Code) = New SilaOfflineBarcodeHit() With {.Item = it, .UnitId = b.UnitId}
             Next
         Next
-        _accountById = New Dictionary(Of Long, VelratoSnapAccount)(Accounts.Count)
+        _accountById = New Dictionary(Of Long, SilaSnapAccount)(Accounts.Count)
         For Each a In Accounts
             _accountById(a.Id) = a
         Next
-        _currencyById = New Dictionary(Of Integer, VelratoSnapCurrency)()
+        _currencyById = New Dictionary(Of Integer, SilaSnapCurrency)()
         For Each c In Currencies
             _currencyById(c.Id) = c
         Next
@@ -200,31 +200,31 @@ Public NotInheritable Class VelratoOfflineSnapshot
         If _itemById Is Nothing Then BuildIndexes()
     End Sub
 
-    Public Function FindItem(itemId As Integer) As VelratoSnapItem
+    Public Function FindItem(itemId As Integer) As SilaSnapItem
         EnsureIndexes()
-        Dim it As VelratoSnapItem = Nothing
+        Dim it As SilaSnapItem = Nothing
         _itemById.TryGetValue(itemId, it)
         Return it
     End Function
 
-    Public Function FindByBarcode(code As String) As VelratoOfflineBarcodeHit
+    Public Function FindByBarcode(code As String) As SilaOfflineBarcodeHit
         EnsureIndexes()
         If code Is Nothing Then Return Nothing
-        Dim hit As VelratoOfflineBarcodeHit = Nothing
+        Dim hit As SilaOfflineBarcodeHit = Nothing
         _barcode.TryGetValue(code, hit)
         Return hit
     End Function
 
-    Public Function FindAccount(accountId As Long) As VelratoSnapAccount
+    Public Function FindAccount(accountId As Long) As SilaSnapAccount
         EnsureIndexes()
-        Dim a As VelratoSnapAccount = Nothing
+        Dim a As SilaSnapAccount = Nothing
         _accountById.TryGetValue(accountId, a)
         Return a
     End Function
 
-    Public Function FindCurrency(currencyId As Integer) As VelratoSnapCurrency
+    Public Function FindCurrency(currencyId As Integer) As SilaSnapCurrency
         EnsureIndexes()
-        Dim c As VelratoSnapCurrency = Nothing
+        Dim c As SilaSnapCurrency = Nothing
         _currencyById.TryGetValue(currencyId, c)
         Return c
     End Function
@@ -232,7 +232,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
     ''' <summary>
     ''' Returns the first book with this sheet id, found by a linear scan without an index.
     ''' </summary>
-    Public Function FindBook(sheetId As Long) As VelratoSnapBook
+    Public Function FindBook(sheetId As Long) As SilaSnapBook
         For Each b In Books
             If b.SheetId = sheetId Then Return b
         Next
@@ -309,9 +309,9 @@ Public NotInheritable Class VelratoOfflineSnapshot
     ''' START with the first word first, at most <paramref name="limit"/> of them.
     ''' Returns the snapshot's own <see cref="VelratoSnapItem"/> objects.
     ''' </summary>
-    Public Function SearchItems(text As String, limit As Integer) As List(Of VelratoSnapItem)
+    Public Function SearchItems(text As String, limit As Integer) As List(Of SilaSnapItem)
         EnsureIndexes()
-        Dim found As New List(Of VelratoSnapItem)()
+        Dim found As New List(Of SilaSnapItem)()
         Dim words As String() = Fold(text).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
         ' Blank or whitespace-only text, or a limit of 0 or less, returns an empty list.
         If words.Length = 0 OrElse limit <= 0 Then Return found
@@ -323,7 +323,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
             ' it, so BuildIndexes must run after Items changes.
             Dim hay As String() = New String(Items.Count - 1) {}
             For i As Integer = 0 To Items.Count - 1
-                Dim it As VelratoSnapItem = Items(i)
+                Dim it As SilaSnapItem = Items(i)
                 ' The name, the code and every barcode are joined by spaces, so a word may
                 ' match any of them.
                 Dim sb As New StringBuilder(it.Name)
@@ -336,7 +336,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
             _hay = hay
         End If
 
-        Dim later As New List(Of VelratoSnapItem)()
+        Dim later As New List(Of SilaSnapItem)()
         For i As Integer = 0 To _hay.Length - 1
             Dim h As String = _hay(i)
             Dim allThere As Boolean = True
@@ -350,7 +350,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
             Next
             If Not allThere Then Continue For
 
-            Dim it As VelratoSnapItem = Items(i)
+            Dim it As SilaSnapItem = Items(i)
             ' Only the name counts for the first-word preference. An item that matches on its
             ' code or barcode goes to the later group.
             If Fold(it.Name).StartsWith(words(0), StringComparison.Ordinal) Then
@@ -377,7 +377,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
     ''' granted, the book's own boxes when the book points into a tree, and
     ''' otherwise every cash account.
     ''' </summary>
-    Public Function CashBoxIdsFor(book As VelratoSnapBook, Optional showAll As Boolean = False) As HashSet(Of Long)
+    Public Function CashBoxIdsFor(book As SilaSnapBook, Optional showAll As Boolean = False) As HashSet(Of Long)
         Dim boxes As New HashSet(Of Long)()
         If book Is Nothing Then Return boxes
         ' A kind 9 book needs payment access; without it no box is returned at all.
@@ -436,7 +436,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
     ''' point into a tree or he may view the whole tree, every account and
     ''' ledger account.
     ''' </summary>
-    Public Function OfferableCashBoxIds(book As VelratoSnapBook, Optional showAll As Boolean = False) As HashSet(Of Long)
+    Public Function OfferableCashBoxIds(book As SilaSnapBook, Optional showAll As Boolean = False) As HashSet(Of Long)
         Dim boxes As New HashSet(Of Long)()
         If book Is Nothing Then Return boxes
         ' A payment book offers nothing to a user without payment access.
@@ -479,9 +479,9 @@ Public NotInheritable Class VelratoOfflineSnapshot
     ''' the book, or a box-like account when he may change boxes and view
     ''' the whole tree.
     ''' </summary>
-    Public Function EngineAcceptsCashBox(book As VelratoSnapBook, accountId As Long) As Boolean
+    Public Function EngineAcceptsCashBox(book As SilaSnapBook, accountId As Long) As Boolean
         If book Is Nothing Then Return False
-        Dim a As VelratoSnapAccount = FindAccount(accountId)
+        Dim a As SilaSnapAccount = FindAccount(accountId)
         ' Any cash account is accepted, whatever the book.
         If a IsNot Nothing AndAlso (a.KindMask And 4) <> 0 Then Return True
 
@@ -494,7 +494,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
     End Function
 
     ''' <summary>Whether an item is offered for this user while writing against this sheet.</summary>
-    Public Function ItemAllowedInBook(book As VelratoSnapBook, itemId As Integer) As Boolean
+    Public Function ItemAllowedInBook(book As SilaSnapBook, itemId As Integer) As Boolean
         If book Is Nothing Then Return False
         If Not book.ScopedItems Then Return True
         Dim ids As HashSet(Of Integer) = Nothing
@@ -507,7 +507,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
     ''' Whether an account may be chosen in the book's customer or supplier
     ''' column - the offline image of the server's tree and kind test.
     ''' </summary>
-    Public Function AccountInBook(account As VelratoSnapAccount, book As VelratoSnapBook,
+    Public Function AccountInBook(account As SilaSnapAccount, book As SilaSnapBook,
                                    supplierBook As Boolean) As Boolean
         If account Is Nothing OrElse book Is Nothing Then Return False
         ' Tree ids take precedence over roots and kinds, and the account's direct parent must
@@ -529,11 +529,11 @@ Public NotInheritable Class VelratoOfflineSnapshot
     ''' <summary>How old this snapshot is at <paramref name="nowUtc"/>, and whether the server changed since.</summary>
     Public Function AgeAt(nowUtc As DateTime,
                           Optional newestKnownServerChangeUtc As DateTime? = Nothing) _
-        As VelratoOfflineSnapshotAge
+        As SilaOfflineSnapshotAge
 
         ' BuiltUtc is on the server's clock, so a local clock running behind gives a negative
         ' Age. OlderThanKnownServerChange is False when no change time is given.
-        Return New VelratoOfflineSnapshotAge() With {
+        Return New SilaOfflineSnapshotAge() With {
             .BuiltUtc = BuiltUtc,
             .Age = nowUtc - BuiltUtc,
             .OlderThanKnownServerChange =
@@ -586,11 +586,11 @@ Public NotInheritable Class VelratoOfflineSnapshot
     ' Each offline sale, as ONE rate per customer, item and currency - latest
     ' document wins.  Kept apart from the captured history so a query reads
     ' the base except where this moved it.
-    Private _saleDelta As Dictionary(Of String, VelratoSnapLastSale) = New Dictionary(Of String, VelratoSnapLastSale)(StringComparer.Ordinal)
+    Private _saleDelta As Dictionary(Of String, SilaSnapLastSale) = New Dictionary(Of String, SilaSnapLastSale)(StringComparer.Ordinal)
     ''' <summary>
     ''' Offline purchase rates per item and currency; the latest document wins.
     ''' </summary>
-    Private _purchaseDelta As Dictionary(Of String, VelratoSnapLastPurchase) = New Dictionary(Of String, VelratoSnapLastPurchase)(StringComparer.Ordinal)
+    Private _purchaseDelta As Dictionary(Of String, SilaSnapLastPurchase) = New Dictionary(Of String, SilaSnapLastPurchase)(StringComparer.Ordinal)
     ''' <summary>The items an offline purchase re-priced.</summary>
     Private _costChanged As New HashSet(Of Integer)()
     ''' <summary>For each item, the serials an offline sale gave out.</summary>
@@ -610,8 +610,8 @@ Public NotInheritable Class VelratoOfflineSnapshot
         ' and entries voided since the last call drop out.
         _qtyDelta = New Dictionary(Of Long, Decimal)()
         _balDelta = New Dictionary(Of Long, Decimal)()
-        _saleDelta = New Dictionary(Of String, VelratoSnapLastSale)(StringComparer.Ordinal)
-        _purchaseDelta = New Dictionary(Of String, VelratoSnapLastPurchase)(StringComparer.Ordinal)
+        _saleDelta = New Dictionary(Of String, SilaSnapLastSale)(StringComparer.Ordinal)
+        _purchaseDelta = New Dictionary(Of String, SilaSnapLastPurchase)(StringComparer.Ordinal)
         _costChanged = New HashSet(Of Integer)()
         _serialTaken = New Dictionary(Of Integer, HashSet(Of String))()
         _serialBack = New Dictionary(Of Integer, HashSet(Of String))()
@@ -776,7 +776,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
                 If line Is Nothing Then Continue For
                 ' An item not carried moves no stock and records no rate, but its priced line
                 ' still adds to the total and so to the balance.
-                Dim it As VelratoSnapItem = FindItem(ToInt(line("item_id")))
+                Dim it As SilaSnapItem = FindItem(ToInt(line("item_id")))
                 Dim qty As Decimal = Dec(line("quantity"))
 
                 ' The price per base unit becomes the customer's last rate
@@ -858,7 +858,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
     ''' </summary>
     Public Function TryLastSale(customerId As Long, itemId As Integer,
                                  currencyId As Integer,
-                                 ByRef sale As VelratoSnapLastSale) As Boolean
+                                 ByRef sale As SilaSnapLastSale) As Boolean
         sale = Nothing
         ' No customer at all - nothing to open on.
         If customerId <= 0 Then Return True
@@ -877,7 +877,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
     Private Sub RecordSale(customerId As Long, itemId As Integer, currencyId As Integer,
                            unitPrice As Decimal, documentDate As Date)
         Dim k As String = LastSaleKey(customerId, itemId, currencyId)
-        Dim base As VelratoSnapLastSale = Nothing
+        Dim base As SilaSnapLastSale = Nothing
         ' The comparison is made against the offline rate already recorded, if any, and
         ' otherwise against the captured one.
         If Not _saleDelta.TryGetValue(k, base) Then LastSales.TryGetValue(k, base)
@@ -885,14 +885,14 @@ Public NotInheritable Class VelratoOfflineSnapshot
         ' earlier one. A document older than the captured last sale leaves the captured one in
         ' place.
         If base Is Nothing OrElse base.DocumentDate <= documentDate Then
-            _saleDelta(k) = New VelratoSnapLastSale() With {.UnitPrice = unitPrice, .DocumentDate = documentDate}
+            _saleDelta(k) = New SilaSnapLastSale() With {.UnitPrice = unitPrice, .DocumentDate = documentDate}
         End If
     End Sub
 
     ''' <summary>Records the rates an offline purchase invoice paid, so the next purchase opens on them.</summary>
     Private Sub ApplyCapturedPurchase(body As JObject)
         ' Only an approvable purchase book that moves stock writes the unit cost.
-        Dim pardaftar As VelratoSnapBook = FindBook(ToLong(body("sheet_id")))
+        Dim pardaftar As SilaSnapBook = FindBook(ToLong(body("sheet_id")))
         ' This is the same gate ApplyCapturedSerials uses for purchase invoices, and the two
         ' must stay in step. A book that fails it marks no cost as changed.
         If pardaftar Is Nothing OrElse pardaftar.Kind <> 2 _
@@ -918,7 +918,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
         For Each jl In lines
             Dim line = TryCast(jl, JObject)
             If line Is Nothing Then Continue For
-            Dim it As VelratoSnapItem = FindItem(ToInt(line("item_id")))
+            Dim it As SilaSnapItem = FindItem(ToInt(line("item_id")))
             ' Any item the document moved no longer has its captured cost,
             ' whatever price the line carries.
             If it IsNot Nothing Then _costChanged.Add(it.Id)
@@ -935,11 +935,11 @@ Public NotInheritable Class VelratoOfflineSnapshot
                 3, MidpointRounding.AwayFromZero)
             ' For example, 10 for a pack of factor 3 gives 3.3333... and is stored as 3.333.
             Dim k As String = LastPurchaseKey(it.Id, currencyId)
-            Dim base As VelratoSnapLastPurchase = Nothing
+            Dim base As SilaSnapLastPurchase = Nothing
             If Not _purchaseDelta.TryGetValue(k, base) Then LastPurchases.TryGetValue(k, base)
             ' The latest date wins and ties go to the entry applied later, as in RecordSale.
             If base Is Nothing OrElse base.DocumentDate <= [when] Then
-                _purchaseDelta(k) = New VelratoSnapLastPurchase() With {
+                _purchaseDelta(k) = New SilaSnapLastPurchase() With {
                     .UnitPrice = unitCost, .DocumentDate = [when]}
             End If
         Next
@@ -1053,7 +1053,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
         ElseIf kind = "sale.return" Then
             isBack = True
         ElseIf kind = "purchase.invoice" Then
-            Dim pardaftar As VelratoSnapBook = FindBook(ToLong(body("sheet_id")))
+            Dim pardaftar As SilaSnapBook = FindBook(ToLong(body("sheet_id")))
             If pardaftar Is Nothing OrElse pardaftar.Kind <> 2 _
                 OrElse pardaftar.StopsMovement _
                 OrElse Not Can(VelratoPermissionCatalog.DocumentPermissionKey(
@@ -1102,7 +1102,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
     ''' True with <paramref name="purchase"/> Nothing means there is none.
     ''' </summary>
     Public Function TryLastPurchase(itemId As Integer, currencyId As Integer,
-                                     ByRef purchase As VelratoSnapLastPurchase) As Boolean
+                                     ByRef purchase As SilaSnapLastPurchase) As Boolean
         purchase = Nothing
         ' Without the history, or without the whole purchase-type list, the snapshot cannot
         ' answer.
@@ -1233,8 +1233,8 @@ Public NotInheritable Class VelratoOfflineSnapshot
         store.WriteProtected(FileName(UserNo), ToBytes())
     End Sub
 
-    Public Shared Function Load(store As VelratoOfflineStore, userNumber As Long) As VelratoOfflineSnapshotLoadResult
-        Dim result As New VelratoOfflineSnapshotLoadResult()
+    Public Shared Function Load(store As VelratoOfflineStore, userNumber As Long) As SilaOfflineSnapshotLoadResult
+        Dim result As New SilaOfflineSnapshotLoadResult()
         Dim bytes As Byte()
         Try
             bytes = store.ReadProtected(FileName(userNumber))
@@ -1251,8 +1251,8 @@ Public NotInheritable Class VelratoOfflineSnapshot
         Return FromBytes(bytes)
     End Function
 
-    Public Shared Function FromBytes(bytes As Byte()) As VelratoOfflineSnapshotLoadResult
-        Dim result As New VelratoOfflineSnapshotLoadResult()
+    Public Shared Function FromBytes(bytes As Byte()) As SilaOfflineSnapshotLoadResult
+        Dim result As New SilaOfflineSnapshotLoadResult()
         ' Fewer than 8 bytes cannot hold the magic and the version.
         If bytes Is Nothing OrElse bytes.Length < 8 OrElse bytes(0) <> Magic(0) OrElse bytes(1) <> Magic(1) _
             OrElse bytes(2) <> Magic(2) OrElse bytes(3) <> Magic(3) Then
@@ -1795,7 +1795,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
         Dim userRow As JArray = DirectCast(root("user"), JArray)
         ' Index 13 is read only when present, so shorter user rows still load, with ShowSarPay
         ' False.
-        snap.User = New VelratoSnapUser() With {
+        snap.User = New SilaSnapUser() With {
             .UserNo = userRow(0).Value(Of Long)(),
             .Name = userRow(1).Value(Of String)(),
             .GroupNo = userRow(2).Value(Of Long)(),
@@ -1813,7 +1813,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
 
         ' The kitchen row is optional, and any missing field reads False.
         Dim kitchenRow As JArray = TryCast(root("kitchen"), JArray)
-        snap.Kitchen = New VelratoSnapKitchen() With {
+        snap.Kitchen = New SilaSnapKitchen() With {
             .Enabled = kitchenRow IsNot Nothing AndAlso kitchenRow.Count > 0 AndAlso kitchenRow(0).Value(Of Boolean)(),
             .GroupTickets = kitchenRow IsNot Nothing AndAlso kitchenRow.Count > 1 AndAlso kitchenRow(1).Value(Of Boolean)(),
             .AllowKitchenPrint = kitchenRow IsNot Nothing AndAlso kitchenRow.Count > 2 AndAlso kitchenRow(2).Value(Of Boolean)(),
@@ -1832,7 +1832,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
         End If
 
         Dim setRow As JArray = DirectCast(root("settings"), JArray)
-        snap.Settings = New VelratoSnapSettings() With {
+        snap.Settings = New SilaSnapSettings() With {
             .BaseCurrencyId = setRow(0).Value(Of Integer)(),
             .AllowTaqreep = setRow(1).Value(Of Boolean)(),
             .AllowRepeatItem = setRow(2).Value(Of Boolean)(),
@@ -1853,7 +1853,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
         If numberDigits IsNot Nothing Then snap.Settings.NumberDigits = numberDigits
 
         Dim compRow As JArray = DirectCast(root("company"), JArray)
-        snap.Company = New VelratoSnapCompany() With {
+        snap.Company = New SilaSnapCompany() With {
             .Title = compRow(0).Value(Of String)(),
             .SubTitle = compRow(1).Value(Of String)(),
             .Address = compRow(2).Value(Of String)(),
@@ -1870,7 +1870,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
 
         For Each bookToken As JToken In DirectCast(root("books"), JArray)
             Dim br As JArray = DirectCast(bookToken, JArray)
-            snap.Books.Add(New VelratoSnapBook() With {
+            snap.Books.Add(New SilaSnapBook() With {
                 .SheetId = br(0).Value(Of Long)(),
                 .Name = br(1).Value(Of String)(),
                 .Kind = br(2).Value(Of Integer)(),
@@ -1911,7 +1911,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
 
         For Each curToken As JToken In DirectCast(root("currencies"), JArray)
             Dim cr As JArray = DirectCast(curToken, JArray)
-            snap.Currencies.Add(New VelratoSnapCurrency() With {
+            snap.Currencies.Add(New SilaSnapCurrency() With {
                 .Id = cr(0).Value(Of Integer)(),
                 .Name = cr(1).Value(Of String)(),
                 .Rate = cr(2).Value(Of Decimal)()})
@@ -1919,17 +1919,17 @@ Public NotInheritable Class VelratoOfflineSnapshot
 
         For Each storeToken As JToken In DirectCast(root("stores"), JArray)
             Dim sr As JArray = DirectCast(storeToken, JArray)
-            snap.Stores.Add(New VelratoSnapStore() With {
+            snap.Stores.Add(New SilaSnapStore() With {
                 .Id = sr(0).Value(Of Integer)(),
                 .Name = sr(1).Value(Of String)()})
         Next
 
         Dim itemRows As JArray = DirectCast(root("items"), JArray)
-        snap.Items = New List(Of VelratoSnapItem)(itemRows.Count)
+        snap.Items = New List(Of SilaSnapItem)(itemRows.Count)
         For Each itemToken As JToken In itemRows
             Dim ir As JArray = DirectCast(itemToken, JArray)
             Dim flags As Integer = ir(6).Value(Of Integer)()
-            Dim it As New VelratoSnapItem() With {
+            Dim it As New SilaSnapItem() With {
                 .Id = ir(0).Value(Of Integer)(),
                 .Code = ir(1).Value(Of String)(),
                 .Name = ir(2).Value(Of String)(),
@@ -1947,10 +1947,10 @@ Public NotInheritable Class VelratoOfflineSnapshot
             Dim unitRows As JArray = DirectCast(ir(10), JArray)
             ' An empty unit list gives a zero-length array, since Dim units(-1) declares no
             ' elements.
-            Dim units(unitRows.Count - 1) As VelratoSnapUnit
+            Dim units(unitRows.Count - 1) As SilaSnapUnit
             For ui As Integer = 0 To unitRows.Count - 1
                 Dim ur As JArray = DirectCast(unitRows(ui), JArray)
-                units(ui) = New VelratoSnapUnit() With {
+                units(ui) = New SilaSnapUnit() With {
                     .UnitId = ur(0).Value(Of Integer)(),
                     .Name = ur(1).Value(Of String)(),
                     .Factor = ur(2).Value(Of Decimal)(),
@@ -1981,10 +1981,10 @@ Public NotInheritable Class VelratoOfflineSnapshot
         Next
 
         Dim accountRows As JArray = DirectCast(root("accounts"), JArray)
-        snap.Accounts = New List(Of VelratoSnapAccount)(accountRows.Count)
+        snap.Accounts = New List(Of SilaSnapAccount)(accountRows.Count)
         For Each accountToken As JToken In accountRows
             Dim ar As JArray = DirectCast(accountToken, JArray)
-            snap.Accounts.Add(New VelratoSnapAccount() With {
+            snap.Accounts.Add(New SilaSnapAccount() With {
                 .Id = ar(0).Value(Of Long)(),
                 .Number = ar(1).Value(Of String)(),
                 .Name = ar(2).Value(Of String)(),
@@ -2003,7 +2003,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
 
         For Each cashToken As JToken In DirectCast(root("book_cash"), JArray)
             Dim cr As JArray = DirectCast(cashToken, JArray)
-            snap.BookCashAccounts.Add(New VelratoSnapBookAccount() With {
+            snap.BookCashAccounts.Add(New SilaSnapBookAccount() With {
                 .SheetId = cr(0).Value(Of Long)(),
                 .AccountId = cr(1).Value(Of Long)(),
                 .Number = cr(2).Value(Of String)(),
@@ -2014,7 +2014,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
         For Each ledgerToken As JToken In DirectCast(root("ledger"), JArray)
             Dim lr As JArray = DirectCast(ledgerToken, JArray)
             ' Rows shorter than six fields carry no flags, and both IsMa and IsDa read True.
-            snap.Ledger.Add(New VelratoSnapLedgerAccount() With {
+            snap.Ledger.Add(New SilaSnapLedgerAccount() With {
                 .Id = lr(0).Value(Of Long)(),
                 .Number = lr(1).Value(Of String)(),
                 .Name = lr(2).Value(Of String)(),
@@ -2025,7 +2025,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
 
         For Each catToken As JToken In DirectCast(root("categories"), JArray)
             Dim cr As JArray = DirectCast(catToken, JArray)
-            snap.Categories.Add(New VelratoSnapCategory() With {
+            snap.Categories.Add(New SilaSnapCategory() With {
                 .Id = cr(0).Value(Of Long)(),
                 .Code = cr(1).Value(Of String)(),
                 .Name = cr(2).Value(Of String)(),
@@ -2035,7 +2035,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
 
         For Each layoutToken As JToken In DirectCast(root("layouts"), JArray)
             Dim lr As JArray = DirectCast(layoutToken, JArray)
-            snap.Layouts.Add(New VelratoSnapLayout() With {
+            snap.Layouts.Add(New SilaSnapLayout() With {
                 .ReportName = lr(0).Value(Of String)(),
                 .DocumentType = lr(1).Value(Of Integer)(),
                 .Base64 = lr(2).Value(Of String)()})
@@ -2068,7 +2068,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
                 Dim sr As JArray = DirectCast(saleToken, JArray)
                 ' When a row repeats a key, the last one wins.
                 snap.LastSales(LastSaleKey(sr(0).Value(Of Long)(), sr(1).Value(Of Integer)(), sr(2).Value(Of Integer)())) =
-                    New VelratoSnapLastSale() With {
+                    New SilaSnapLastSale() With {
                         .UnitPrice = NDec(sr(3)),
                         .DocumentDate = DateTime.ParseExact(sr(4).Value(Of String)(), "yyyy-MM-dd", CultureInfo.InvariantCulture)}
             Next
@@ -2091,7 +2091,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
             For Each lpToken As JToken In lpRows
                 Dim pr As JArray = DirectCast(lpToken, JArray)
                 snap.LastPurchases(LastPurchaseKey(pr(0).Value(Of Integer)(), pr(1).Value(Of Integer)())) =
-                    New VelratoSnapLastPurchase() With {
+                    New SilaSnapLastPurchase() With {
                         .UnitPrice = NDec(pr(2)),
                         .DocumentDate = DateTime.ParseExact(pr(3).Value(Of String)(), "yyyy-MM-dd", CultureInfo.InvariantCulture)}
             Next
@@ -2108,7 +2108,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
         If version >= 6 AndAlso caRows IsNot Nothing Then
             For Each caToken As JToken In caRows
                 Dim car As JArray = DirectCast(caToken, JArray)
-                snap.CurrencyAccounts.Add(New VelratoSnapSideAccount() With {
+                snap.CurrencyAccounts.Add(New SilaSnapSideAccount() With {
                     .SheetId = car(0).Value(Of Long)(),
                     .Side = car(1).Value(Of Integer)(),
                     .AccountId = car(2).Value(Of Long)(),
@@ -2160,7 +2160,7 @@ Public NotInheritable Class VelratoOfflineSnapshot
         If version >= 8 AndAlso shiftRow IsNot Nothing Then
             snap.ShiftCarried = True
             If shiftRow.Count >= 3 Then
-                snap.OpenShift = New VelratoSnapShift() With {
+                snap.OpenShift = New SilaSnapShift() With {
                     .ShiftId = shiftRow(0).Value(Of Long)(),
                     .ShiftNo = shiftRow(1).Value(Of String)(),
                     .OpenLocal = DateTime.ParseExact(shiftRow(2).Value(Of String)(), "yyyy-MM-ddTHH:mm:ss", CultureInfo.InvariantCulture)}

@@ -68,7 +68,7 @@ Public NotInheritable Class VelratoOfflineStore
     Private ReadOnly _corruptDir As String
     Private ReadOnly _machineHash As String
     Private ReadOnly _clock As Func(Of Date)
-    Private ReadOnly _options As VelratoOfflineStoreOptions
+    Private ReadOnly _options As SilaOfflineStoreOptions
     Private ReadOnly _gate As New Object()
     Private ReadOnly _corruptFiles As New List(Of String)
 
@@ -77,7 +77,7 @@ Public NotInheritable Class VelratoOfflineStore
     ' is retried at the next capture and heal pass, and is overlaid in memory on every read
     ' meanwhile. Memory only. All access happens under _gate.
     Private ReadOnly _pendingVoidMarks As New Dictionary(Of Long, Long)
-    Private _holder As VelratoOfflineMutexHolder
+    Private _holder As SilaOfflineMutexHolder
     Private _device As DeviceData
     ''' <summary>
     ''' Invariant: _reserved &gt;= _lastSeq. The difference is seqs that were reserved but have
@@ -104,7 +104,7 @@ Public NotInheritable Class VelratoOfflineStore
     Private ReadOnly _fileMirrors As String()
     Private _fileMirrorFailures As Integer
 
-    Private Sub New(dir As String, machineHash As String, clock As Func(Of Date), options As VelratoOfflineStoreOptions, holder As VelratoOfflineMutexHolder)
+    Private Sub New(dir As String, machineHash As String, clock As Func(Of Date), options As SilaOfflineStoreOptions, holder As SilaOfflineMutexHolder)
         _dir = dir
         _docsDir = Path.Combine(dir, "docs")
         _stateDir = Path.Combine(dir, "state")
@@ -269,20 +269,20 @@ Public NotInheritable Class VelratoOfflineStore
     ''' process yields InUse; an existing store of another machine hash is refused; otherwise
     ''' recovery runs completely before the store is returned.
     ''' </summary>
-    Public Shared Function Open(rootFolder As String, companyKey As String, machineHash As String, clock As Func(Of Date), Optional options As VelratoOfflineStoreOptions = Nothing) As VelratoOfflineOpenResult
+    Public Shared Function Open(rootFolder As String, companyKey As String, machineHash As String, clock As Func(Of Date), Optional options As SilaOfflineStoreOptions = Nothing) As SilaOfflineOpenResult
         If String.IsNullOrWhiteSpace(rootFolder) OrElse companyKey Is Nothing OrElse Not CompanyKeyRule.IsMatch(companyKey) OrElse String.IsNullOrEmpty(machineHash) OrElse clock Is Nothing Then
             Throw New ArgumentException("open arguments")
         End If
-        Dim opts As VelratoOfflineStoreOptions = If(options, New VelratoOfflineStoreOptions())
-        Dim result As New VelratoOfflineOpenResult()
+        Dim opts As SilaOfflineStoreOptions = If(options, New SilaOfflineStoreOptions())
+        Dim result As New SilaOfflineOpenResult()
         Dim dir As String = Path.Combine(Path.GetFullPath(rootFolder), companyKey)
-        Dim holder As VelratoOfflineMutexHolder = Nothing
+        Dim holder As SilaOfflineMutexHolder = Nothing
         Dim store As VelratoOfflineStore = Nothing
         Try
             Directory.CreateDirectory(dir)
             ' The mutex is taken before anything in the store folder is read or written. A
             ' negative wait is treated as 0.
-            holder = VelratoOfflineMutexHolder.TryAcquire(StoreMutexName(dir), Math.Max(0, opts.MutexWaitMs), opts.MachineScope)
+            holder = SilaOfflineMutexHolder.TryAcquire(StoreMutexName(dir), Math.Max(0, opts.MutexWaitMs), opts.MachineScope)
             If holder Is Nothing Then
                 result.Status = VelratoOfflineOpenStatus.InUse
                 result.Detail = "another process holds this store"
@@ -314,7 +314,7 @@ Public NotInheritable Class VelratoOfflineStore
         Return "VelratoOfflineStore-" & VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(Encoding.UTF8.GetBytes(full))).Substring(0, 32)
     End Function
 
-    Private Sub Initialize(result As VelratoOfflineOpenResult)
+    Private Sub Initialize(result As SilaOfflineOpenResult)
         result.Status = VelratoOfflineOpenStatus.Ok
         Dim devicePath As String = Path.Combine(_dir, "device.dat")
         ' Without device.dat the store opens Ok but unprovisioned, and recovery does not run.
@@ -398,11 +398,11 @@ Public NotInheritable Class VelratoOfflineStore
         End Get
     End Property
 
-    Public ReadOnly Property Device As VelratoOfflineDeviceInfo
+    Public ReadOnly Property Device As SilaOfflineDeviceInfo
         Get
             If _device Is Nothing Then Return Nothing
             ' The copy carries the public keys only. The private signing key is left out.
-            Return New VelratoOfflineDeviceInfo() With {.DeviceKey = _device.DeviceKey, .DeviceCode = _device.DeviceCode, .SignPublicKey = _device.SignPublic, .CompanyPublicKey = _device.CompanyPublic, .FirstSeq = _device.FirstSeq, .ProvisionedUtc = _device.ProvisionedUtc}
+            Return New SilaOfflineDeviceInfo() With {.DeviceKey = _device.DeviceKey, .DeviceCode = _device.DeviceCode, .SignPublicKey = _device.SignPublic, .CompanyPublicKey = _device.CompanyPublic, .FirstSeq = _device.FirstSeq, .ProvisionedUtc = _device.ProvisionedUtc}
         End Get
     End Property
 
@@ -609,7 +609,7 @@ Public NotInheritable Class VelratoOfflineStore
         ' TryLoadDoc, and the first one that loads becomes the chain tip. With no valid doc
         ' the tip stays at FirstSeq - 1 with ZeroSeal, which is where a fresh store starts.
         For i As Integer = seqs.Count - 1 To 0 Step -1
-            Dim e As VelratoOfflineEntry = Nothing
+            Dim e As SilaOfflineEntry = Nothing
             If TryLoadDoc(DocPath(seqs(i)), seqs(i), e) Then
                 maxValid = e.Seq
                 maxSeal = e.Seal
@@ -704,7 +704,7 @@ Public NotInheritable Class VelratoOfflineStore
         payload("reason") = New JValue("reserved_without_entry")
         ' A marker carries a fresh random request id, user and branch 0, and a local date
         ' taken from its own stamp.
-        Dim entry As VelratoOfflineEntry = VelratoOfflineSeal.Build(_device.DeviceCode, seq, "desktop.gap", Guid.NewGuid().ToString("D"), 0, 0, stamp, stamp.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture), VelratoOfflineCanonicalJson.Write(payload), "offline-store", _lastSeal, _device.SignPrivate)
+        Dim entry As SilaOfflineEntry = VelratoOfflineSeal.Build(_device.DeviceCode, seq, "desktop.gap", Guid.NewGuid().ToString("D"), 0, 0, stamp, stamp.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture), VelratoOfflineCanonicalJson.Write(payload), "offline-store", _lastSeal, _device.SignPrivate)
         WriteAtomic(DocPath(seq), Seal(Encoding.UTF8.GetBytes(entry.ToJson())), True, "gap.doc.temp", "gap.doc.renamed")
         ' The tip moves as soon as the marker doc is durable. The state file written next can
         ' always be rebuilt from that doc.
@@ -732,12 +732,12 @@ Public NotInheritable Class VelratoOfflineStore
 
     ' A doc is taken for a valid entry only when it decrypts, parses, and sits on the
     ' expected seq of this device. Otherwise the file is moved to corrupt/.
-    Private Function TryLoadDoc(filePath As String, expectedSeq As Long, ByRef entry As VelratoOfflineEntry) As Boolean
+    Private Function TryLoadDoc(filePath As String, expectedSeq As Long, ByRef entry As SilaOfflineEntry) As Boolean
         entry = Nothing
         ' The read is outside the Try, so an I/O failure propagates and the file stays where
         ' it is.
         Dim raw As Byte() = File.ReadAllBytes(filePath)
-        Dim e As VelratoOfflineEntry = Nothing
+        Dim e As SilaOfflineEntry = Nothing
         Dim ok As Boolean = False
         Try
             Dim plain As String = StrictUtf8.GetString(VelratoOfflineCrypto.Unprotect(raw))
@@ -766,7 +766,7 @@ Public NotInheritable Class VelratoOfflineStore
     ''' Every valid entry of the store joined with its state, ascending by seq; invalid docs
     ''' are moved to corrupt/ on the way.
     ''' </summary>
-    Public Function ReadAll() As List(Of VelratoOfflineStoredEntry)
+    Public Function ReadAll() As List(Of SilaOfflineStoredEntry)
         SyncLock _gate
             EnsureUsable()
             Dim seqs As New List(Of Long)()
@@ -781,18 +781,18 @@ Public NotInheritable Class VelratoOfflineStore
                 End If
             Next
             seqs.Sort()
-            Dim result As New List(Of VelratoOfflineStoredEntry)()
+            Dim result As New List(Of SilaOfflineStoredEntry)()
             For Each s As Long In seqs
-                Dim e As VelratoOfflineEntry = Nothing
-                If TryLoadDoc(DocPath(s), s, e) Then result.Add(New VelratoOfflineStoredEntry() With {.Entry = e, .State = ReadState(s)})
+                Dim e As SilaOfflineEntry = Nothing
+                If TryLoadDoc(DocPath(s), s, e) Then result.Add(New SilaOfflineStoredEntry() With {.Entry = e, .State = ReadState(s)})
             Next
             Return result
         End SyncLock
     End Function
 
-    Public Function VerifyChain() As VelratoOfflineVerifyResult
-        Dim entries As New List(Of VelratoOfflineEntry)()
-        For Each se As VelratoOfflineStoredEntry In ReadAll()
+    Public Function VerifyChain() As SilaOfflineVerifyResult
+        Dim entries As New List(Of SilaOfflineEntry)()
+        For Each se As SilaOfflineStoredEntry In ReadAll()
             entries.Add(se.Entry)
         Next
         ' Verification starts from ZeroSeal at FirstSeq. Gap markers keep the seqs contiguous.
@@ -853,7 +853,7 @@ Public NotInheritable Class VelratoOfflineStore
     ''' gap that is filled with a marker later. Oversized payloads, invalid input and control
     ''' kinds are rejected before any file is touched.
     ''' </summary>
-    Public Function Capture(kind As String, payloadText As String, requestId As String, userNo As Integer, branchId As Integer, localDate As String, appVersion As String) As VelratoOfflineCaptureResult
+    Public Function Capture(kind As String, payloadText As String, requestId As String, userNo As Integer, branchId As Integer, localDate As String, appVersion As String) As SilaOfflineCaptureResult
         ' Checked before the lock and before any file is touched. 2097152 bytes is 2 MiB of
         ' UTF-8, measured in encoded bytes, not characters.
         If payloadText Is Nothing OrElse VelratoOfflineSeal.IsControlKind(kind) OrElse Encoding.UTF8.GetByteCount(payloadText) > 2097152 Then Throw New ArgumentException("capture arguments")
@@ -866,7 +866,7 @@ Public NotInheritable Class VelratoOfflineStore
     ''' Capture whose payload function is applied to the real reserved seq and stamp inside
     ''' the lock, before the doc is sealed.
     ''' </summary>
-    Public Function CaptureWith(kind As String, payloadFor As Func(Of Long, Date, String), requestId As String, userNo As Integer, branchId As Integer, localDate As String, appVersion As String) As VelratoOfflineCaptureResult
+    Public Function CaptureWith(kind As String, payloadFor As Func(Of Long, Date, String), requestId As String, userNo As Integer, branchId As Integer, localDate As String, appVersion As String) As SilaOfflineCaptureResult
         If payloadFor Is Nothing OrElse VelratoOfflineSeal.IsControlKind(kind) Then Throw New ArgumentException("capture arguments")
         Dim wrapped As Func(Of Long, Date, String) = Function(s As Long, t As Date) As String
                                                          Dim p As String = payloadFor(s, t)
@@ -884,7 +884,7 @@ Public NotInheritable Class VelratoOfflineStore
 
     ' Caller holds _gate. voidTargetSeq > 0 adds the best-effort void mark of that target
     ' after the capture.
-    Private Function CaptureCore(kind As String, payloadFor As Func(Of Long, Date, String), requestId As String, userNo As Integer, branchId As Integer, localDate As String, appVersion As String, voidTargetSeq As Long) As VelratoOfflineCaptureResult
+    Private Function CaptureCore(kind As String, payloadFor As Func(Of Long, Date, String), requestId As String, userNo As Integer, branchId As Integer, localDate As String, appVersion As String, voidTargetSeq As Long) As SilaOfflineCaptureResult
         Dim dev As DeviceData = EnsureUsable()
         If Not VelratoOfflineSeal.IsValidKind(kind) OrElse Not VelratoOfflineSeal.IsValidRequestId(requestId) OrElse Not VelratoOfflineSeal.IsValidLocalDate(localDate) OrElse Not VelratoOfflineSeal.IsValidApp(appVersion) Then Throw New ArgumentException("capture arguments")
         ' A seq reserved by an earlier capture that failed before its doc was written is
@@ -905,7 +905,7 @@ Public NotInheritable Class VelratoOfflineStore
         ' for the first entry. The payload function is called only here, after the seq and
         ' stamp are final. If it throws, the reserved seq is left without a doc and becomes a
         ' gap marker at the next capture.
-        Dim entry As VelratoOfflineEntry = VelratoOfflineSeal.Build(dev.DeviceCode, seq, kind, requestId, userNo, branchId, stamp, localDate, payloadFor(seq, stamp), appVersion, _lastSeal, dev.SignPrivate)
+        Dim entry As SilaOfflineEntry = VelratoOfflineSeal.Build(dev.DeviceCode, seq, kind, requestId, userNo, branchId, stamp, localDate, payloadFor(seq, stamp), appVersion, _lastSeal, dev.SignPrivate)
         ' newOnly: a doc file is created once and never replaced, so an existing doc at this
         ' seq makes the move fail instead of overwriting it.
         WriteAtomic(DocPath(seq), Seal(Encoding.UTF8.GetBytes(entry.ToJson())), True, "doc.temp", "doc.renamed")
@@ -920,7 +920,7 @@ Public NotInheritable Class VelratoOfflineStore
         Dim mirrored As Boolean = TryWriteMirror(entry)
         FaultPoint("capture.mirrored")
         Try
-            Dim info As VelratoOfflineStateInfo = StateFor(entry)
+            Dim info As SilaOfflineStateInfo = StateFor(entry)
             info.MirrorWritten = mirrored
             WriteState(seq, info, "state.temp", "state.renamed")
         Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException
@@ -937,7 +937,7 @@ Public NotInheritable Class VelratoOfflineStore
             End Try
         End If
         FaultPoint("capture.end")
-        Return New VelratoOfflineCaptureResult() With {.Entry = entry, .ClockAdjusted = adjusted, .MirrorWritten = mirrored}
+        Return New SilaOfflineCaptureResult() With {.Entry = entry, .ClockAdjusted = adjusted, .MirrorWritten = mirrored}
     End Function
 
     ''' <summary>
@@ -945,11 +945,11 @@ Public NotInheritable Class VelratoOfflineStore
     ''' The void entry is durable once written; the visible void mark on the target is
     ''' best-effort.
     ''' </summary>
-    Public Function CaptureVoid(targetSeq As Long, reasonText As String, userNo As Integer, branchId As Integer, localDate As String, appVersion As String) As VelratoOfflineVoidResult
+    Public Function CaptureVoid(targetSeq As Long, reasonText As String, userNo As Integer, branchId As Integer, localDate As String, appVersion As String) As SilaOfflineVoidResult
         SyncLock _gate
             EnsureUsable()
             If Not VelratoOfflineSeal.IsValidLocalDate(localDate) OrElse Not VelratoOfflineSeal.IsValidApp(appVersion) Then Throw New ArgumentException("void arguments")
-            Dim result As New VelratoOfflineVoidResult()
+            Dim result As New SilaOfflineVoidResult()
             Dim reason As String = If(reasonText, String.Empty).Trim()
             ' The checks run in this order: empty after trimming, then longer than
             ' MaxVoidReasonLength in UTF-16 characters, then not writable as canonical JSON.
@@ -968,7 +968,7 @@ Public NotInheritable Class VelratoOfflineStore
                 result.Status = VelratoOfflineVoidStatus.ReasonInvalid
                 Return result
             End Try
-            Dim target As VelratoOfflineStoredEntry = ReadEntry(targetSeq)
+            Dim target As SilaOfflineStoredEntry = ReadEntry(targetSeq)
             If target Is Nothing Then
                 result.Status = VelratoOfflineVoidStatus.TargetNotFound
                 Return result
@@ -983,7 +983,7 @@ Public NotInheritable Class VelratoOfflineStore
                 result.Status = VelratoOfflineVoidStatus.AlreadyVoided
                 Return result
             End If
-            Dim capture As VelratoOfflineCaptureResult = CaptureVoidOf(target.Entry, targetSeq, reason, userNo, branchId, localDate, appVersion)
+            Dim capture As SilaOfflineCaptureResult = CaptureVoidOf(target.Entry, targetSeq, reason, userNo, branchId, localDate, appVersion)
             result.Status = VelratoOfflineVoidStatus.Ok
             result.Entry = capture.Entry
             result.ClockAdjusted = capture.ClockAdjusted
@@ -993,7 +993,7 @@ Public NotInheritable Class VelratoOfflineStore
 
     ' The void-entry capture shared by a void and a replacement's second step. Caller
     ' holds _gate.
-    Private Function CaptureVoidOf(targetEntry As VelratoOfflineEntry, targetSeq As Long, reason As String, userNo As Integer, branchId As Integer, localDate As String, appVersion As String) As VelratoOfflineCaptureResult
+    Private Function CaptureVoidOf(targetEntry As SilaOfflineEntry, targetSeq As Long, reason As String, userNo As Integer, branchId As Integer, localDate As String, appVersion As String) As SilaOfflineCaptureResult
         Dim deviceCode As String = _device.DeviceCode
         ' The payload is built inside CaptureCore with the void entry's own seq and stamp. Its
         ' ref has the same seq-device form as the doc file name.
@@ -1066,7 +1066,7 @@ Public NotInheritable Class VelratoOfflineStore
     ''' from the target's, followed by the void entry of the target naming the new entry's
     ''' reference. The payload comes from payloadFor(newSeq, newStamp).
     ''' </summary>
-    Public Function Replace(targetSeq As Long, kind As String, payloadFor As Func(Of Long, Date, String), userNo As Integer, branchId As Integer, localDate As String, appVersion As String) As VelratoOfflineReplaceResult
+    Public Function Replace(targetSeq As Long, kind As String, payloadFor As Func(Of Long, Date, String), userNo As Integer, branchId As Integer, localDate As String, appVersion As String) As SilaOfflineReplaceResult
         If payloadFor Is Nothing OrElse VelratoOfflineSeal.IsControlKind(kind) Then Throw New ArgumentException("replace arguments")
         Dim wrapped As Func(Of Long, Date, String) = Function(s As Long, t As Date) As String
                                                          Dim p As String = payloadFor(s, t)
@@ -1079,8 +1079,8 @@ Public NotInheritable Class VelratoOfflineStore
             ' A replacement left half-finished earlier is completed before this one starts, so
             ' only the newest record can be an unfinished replacement.
             HealIfNeeded()
-            Dim result As New VelratoOfflineReplaceResult()
-            Dim target As VelratoOfflineStoredEntry = ReadEntry(targetSeq)
+            Dim result As New SilaOfflineReplaceResult()
+            Dim target As SilaOfflineStoredEntry = ReadEntry(targetSeq)
             If target Is Nothing Then
                 result.Status = VelratoOfflineReplaceStatus.TargetNotFound
                 Return result
@@ -1106,8 +1106,8 @@ Public NotInheritable Class VelratoOfflineStore
             Try
                 ' First append: the new entry; second append: the void entry of the
                 ' original. A crash between them is repaired at the next open.
-                Dim capture As VelratoOfflineCaptureResult = CaptureCore(kind, wrapped, ReplacementRequestId(target.Entry.RequestId, targetSeq), userNo, branchId, localDate, appVersion, 0L)
-                Dim voidCapture As VelratoOfflineCaptureResult = CaptureVoidOf(target.Entry, targetSeq, ReplaceReason(capture.Entry.Ref), userNo, branchId, localDate, appVersion)
+                Dim capture As SilaOfflineCaptureResult = CaptureCore(kind, wrapped, ReplacementRequestId(target.Entry.RequestId, targetSeq), userNo, branchId, localDate, appVersion, 0L)
+                Dim voidCapture As SilaOfflineCaptureResult = CaptureVoidOf(target.Entry, targetSeq, ReplaceReason(capture.Entry.Ref), userNo, branchId, localDate, appVersion)
                 result.Status = VelratoOfflineReplaceStatus.Ok
                 result.Entry = capture.Entry
                 result.VoidEntry = voidCapture.Entry
@@ -1129,17 +1129,17 @@ Public NotInheritable Class VelratoOfflineStore
     ''' is the id derived from the target's request id and seq. Nothing when the capture was
     ''' never replaced, or the target is missing, has no summary or is a control entry.
     ''' </summary>
-    Public Function FindReplacement(targetSeq As Long) As VelratoOfflineStateInfo
+    Public Function FindReplacement(targetSeq As Long) As SilaOfflineStateInfo
         SyncLock _gate
             EnsureUsable()
-            Dim states As List(Of VelratoOfflineStateInfo) = ListStates()
-            Dim target As VelratoOfflineStateInfo = states.FirstOrDefault(Function(x As VelratoOfflineStateInfo) x.Seq = targetSeq)
+            Dim states As List(Of SilaOfflineStateInfo) = ListStates()
+            Dim target As SilaOfflineStateInfo = states.FirstOrDefault(Function(x As SilaOfflineStateInfo) x.Seq = targetSeq)
             ' A target without a summary or of a control kind is never replaced, so there is
             ' nothing to search for.
             If target Is Nothing OrElse Not target.HasSummary OrElse VelratoOfflineSeal.IsControlKind(target.Kind) Then Return Nothing
             Dim targetRequestId As String = ReplacementRequestId(target.RequestId, targetSeq)
             ' Only a later seq can be the replacement, and it is matched by exact request id.
-            Return states.FirstOrDefault(Function(x As VelratoOfflineStateInfo) x.Seq > targetSeq AndAlso x.RequestId = targetRequestId)
+            Return states.FirstOrDefault(Function(x As SilaOfflineStateInfo) x.Seq > targetSeq AndAlso x.RequestId = targetRequestId)
         End SyncLock
     End Function
 
@@ -1173,7 +1173,7 @@ Public NotInheritable Class VelratoOfflineStore
         ' moved to corrupt/). For example, with tip 10, reserved 12 and doc 11 valid, the tip
         ' becomes 11 and 12 is left for FillGaps.
         While _lastSeq < _reserved AndAlso File.Exists(DocPath(_lastSeq + 1))
-            Dim e As VelratoOfflineEntry = Nothing
+            Dim e As SilaOfflineEntry = Nothing
             If Not TryLoadDoc(DocPath(_lastSeq + 1), _lastSeq + 1, e) Then Exit While
             _lastSeq = e.Seq
             _lastSeal = e.Seal
@@ -1182,7 +1182,7 @@ Public NotInheritable Class VelratoOfflineStore
     End Sub
 
     ' Overlays a pending void mark on a state read, so the mark shows before it is written.
-    Private Sub OverlayPendingMark(info As VelratoOfflineStateInfo)
+    Private Sub OverlayPendingMark(info As SilaOfflineStateInfo)
         ' The info passed in is changed in place.
         If info Is Nothing OrElse _pendingVoidMarks.Count = 0 Then Return
         Dim by As Long
@@ -1201,13 +1201,13 @@ Public NotInheritable Class VelratoOfflineStore
         _healNeeded = False
         If _lastSeq < _device.FirstSeq Then Return False
         Dim i As Long = _lastSeq
-        Dim newInfo As VelratoOfflineStateInfo = Nothing
+        Dim newInfo As SilaOfflineStateInfo = Nothing
         ' Gap markers and seqs without a summary (no readable doc) are skipped. Only the
         ' newest real entry is examined as a possible replacement. For example, with the tip
         ' at 20 being a gap marker and 19 a sale whose request id derives from 12, 19 becomes
         ' the new record.
         While i >= _device.FirstSeq
-            Dim s As VelratoOfflineStateInfo = ReadState(i)
+            Dim s As SilaOfflineStateInfo = ReadState(i)
             If s.HasSummary AndAlso s.Kind <> "desktop.gap" Then
                 newInfo = s
                 Exit While
@@ -1220,13 +1220,13 @@ Public NotInheritable Class VelratoOfflineStore
         Dim oldSeq As Long = ReplacedSeqOf(newInfo.RequestId)
         ' The original has to be older than the new record and still have its doc.
         If oldSeq < _device.FirstSeq OrElse oldSeq >= i OrElse Not File.Exists(DocPath(oldSeq)) Then Return False
-        Dim oldState As VelratoOfflineStateInfo = ReadState(oldSeq)
+        Dim oldState As SilaOfflineStateInfo = ReadState(oldSeq)
         If Not oldState.HasSummary OrElse VelratoOfflineSeal.IsControlKind(oldState.Kind) OrElse oldState.Voided Then Return False
         ' This confirms that the new record really is the replacement of oldSeq. An ordinary
         ' random request id will not match the recomputed one.
         If Not String.Equals(ReplacementRequestId(oldState.RequestId, oldSeq), newInfo.RequestId, StringComparison.Ordinal) Then Return False
-        Dim newEntry As VelratoOfflineEntry = Nothing
-        Dim oldEntry As VelratoOfflineEntry = Nothing
+        Dim newEntry As SilaOfflineEntry = Nothing
+        Dim oldEntry As SilaOfflineEntry = Nothing
         If Not TryLoadDoc(DocPath(i), i, newEntry) OrElse Not TryLoadDoc(DocPath(oldSeq), oldSeq, oldEntry) Then Return False
         ' The void entry reuses the new record's user, branch, local date and app version, so
         ' the completed pair looks as it would have without the crash. It becomes the new tip.
@@ -1237,7 +1237,7 @@ Public NotInheritable Class VelratoOfflineStore
     ' Writes the voided/voided_by mark into targetSeq's state; an equal mark is not
     ' rewritten. Caller holds _gate.
     Private Sub MarkVoided(targetSeq As Long, bySeq As Long, pointTemp As String, pointDone As String)
-        Dim info As VelratoOfflineStateInfo = ReadState(targetSeq)
+        Dim info As SilaOfflineStateInfo = ReadState(targetSeq)
         ' An identical mark is not rewritten. A mark naming a different voiding seq is
         ' overwritten.
         If info.Voided AndAlso info.VoidedBySeq = bySeq Then Return
@@ -1269,7 +1269,7 @@ Public NotInheritable Class VelratoOfflineStore
             Dim mn As Match = StateName.Match(Path.GetFileName(st))
             If Not mn.Success Then Continue For
             Dim sSeq As Long = Long.Parse(mn.Groups(1).Value, CultureInfo.InvariantCulture)
-            Dim info As VelratoOfflineStateInfo = ReadState(sSeq)
+            Dim info As SilaOfflineStateInfo = ReadState(sSeq)
             ' Only void entries whose target doc still exists get their target marked.
             If info.VoidTargetSeq > 0 AndAlso info.Kind = "desktop.void" AndAlso File.Exists(DocPath(info.VoidTargetSeq)) Then MarkVoided(info.VoidTargetSeq, sSeq, Nothing, Nothing)
         Next
@@ -1278,16 +1278,16 @@ Public NotInheritable Class VelratoOfflineStore
     ' When the latest entry is a void, its target's void mark is written (again).
     Private Sub HealVoidMark()
         If _lastSeq >= _device.FirstSeq Then
-            Dim info As VelratoOfflineStateInfo = ReadState(_lastSeq)
+            Dim info As SilaOfflineStateInfo = ReadState(_lastSeq)
             ' This covers a crash between a void entry's doc and its target's mark, when that
             ' void is the newest entry.
             If info.VoidTargetSeq > 0 AndAlso info.Kind = "desktop.void" AndAlso File.Exists(DocPath(info.VoidTargetSeq)) Then MarkVoided(info.VoidTargetSeq, _lastSeq, Nothing, Nothing)
         End If
     End Sub
 
-    Private Shared Function StateFor(e As VelratoOfflineEntry) As VelratoOfflineStateInfo
+    Private Shared Function StateFor(e As SilaOfflineEntry) As SilaOfflineStateInfo
         ' OwnerApproved is read from the payload text. Status fields keep their defaults.
-        Dim info As New VelratoOfflineStateInfo() With {.Seq = e.Seq, .HasSummary = True, .Kind = e.Kind, .Ref = e.Ref, .Device = e.Device, .UserNo = e.UserNo, .BranchId = e.BranchId, .CapturedUtc = e.CapturedUtc, .LocalDate = e.LocalDate, .RequestId = e.RequestId, .OwnerApproved = OwnerApprovedOf(e.Payload)}
+        Dim info As New SilaOfflineStateInfo() With {.Seq = e.Seq, .HasSummary = True, .Kind = e.Kind, .Ref = e.Ref, .Device = e.Device, .UserNo = e.UserNo, .BranchId = e.BranchId, .CapturedUtc = e.CapturedUtc, .LocalDate = e.LocalDate, .RequestId = e.RequestId, .OwnerApproved = OwnerApprovedOf(e.Payload)}
         If e.Kind = "desktop.void" Then
             Try
                 Dim po As JObject = JObject.Parse(e.Payload)
@@ -1319,7 +1319,7 @@ Public NotInheritable Class VelratoOfflineStore
     ''' The JSON of a state file; the entry summary fields are written only when the state
     ''' carries a summary.
     ''' </summary>
-    Private Shared Function StateJson(info As VelratoOfflineStateInfo, updated As Date) As JObject
+    Private Shared Function StateJson(info As SilaOfflineStateInfo, updated As Date) As JObject
         Dim jo As New JObject()
         jo("v") = New JValue(1L)
         jo("state") = New JValue(info.State)
@@ -1346,7 +1346,7 @@ Public NotInheritable Class VelratoOfflineStore
         Return jo
     End Function
 
-    Private Sub WriteState(seq As Long, info As VelratoOfflineStateInfo, pointTemp As String, pointDone As String)
+    Private Sub WriteState(seq As Long, info As SilaOfflineStateInfo, pointTemp As String, pointDone As String)
         Dim jo As JObject = StateJson(info, _clock())
         ' A state file is replaced in place. Its updated_utc is the time of this write.
         WriteAtomic(StatePath(seq), Seal(Encoding.UTF8.GetBytes(VelratoOfflineCanonicalJson.Write(jo))), False, pointTemp, pointDone)
@@ -1360,12 +1360,12 @@ Public NotInheritable Class VelratoOfflineStore
         Return Date.MinValue
     End Function
 
-    Private Shared Function ParseState(seq As Long, text As String) As VelratoOfflineStateInfo
+    Private Shared Function ParseState(seq As Long, text As String) As SilaOfflineStateInfo
         Return ParseStateObject(seq, LoadObject(text))
     End Function
 
-    Private Shared Function ParseStateObject(seq As Long, jo As JObject) As VelratoOfflineStateInfo
-        Dim info As New VelratoOfflineStateInfo() With {.Seq = seq, .State = jo.Value(Of String)("state"), .ResultCode = jo.Value(Of String)("result_code"), .OfficialNo = jo.Value(Of String)("official_no"), .Attempts = CInt(jo.Value(Of Long)("attempts")), .MirrorWritten = jo.Value(Of Boolean)("mirror"), .UpdatedUtc = ParseTime(jo.Value(Of String)("updated_utc"))}
+    Private Shared Function ParseStateObject(seq As Long, jo As JObject) As SilaOfflineStateInfo
+        Dim info As New SilaOfflineStateInfo() With {.Seq = seq, .State = jo.Value(Of String)("state"), .ResultCode = jo.Value(Of String)("result_code"), .OfficialNo = jo.Value(Of String)("official_no"), .Attempts = CInt(jo.Value(Of Long)("attempts")), .MirrorWritten = jo.Value(Of Boolean)("mirror"), .UpdatedUtc = ParseTime(jo.Value(Of String)("updated_utc"))}
         ' The status has to be a known state, and result_code and official_no have to be
         ' present, even if empty. A missing key reads as Nothing and is rejected.
         If Not VelratoOfflineStates.IsValid(info.State) OrElse info.ResultCode Is Nothing OrElse info.OfficialNo Is Nothing Then Throw New InvalidDataException("state")
@@ -1394,16 +1394,16 @@ Public NotInheritable Class VelratoOfflineStore
     ''' The state of a capture by its seq; a missing or unreadable state file is rebuilt from
     ''' its doc first.
     ''' </summary>
-    Public Function GetState(seq As Long) As VelratoOfflineStateInfo
+    Public Function GetState(seq As Long) As SilaOfflineStateInfo
         SyncLock _gate
             EnsureUsable()
             Return ReadState(seq)
         End SyncLock
     End Function
 
-    Private Function ReadState(seq As Long) As VelratoOfflineStateInfo
+    Private Function ReadState(seq As Long) As SilaOfflineStateInfo
         Dim statePathText As String = StatePath(seq)
-        Dim info As VelratoOfflineStateInfo = Nothing
+        Dim info As SilaOfflineStateInfo = Nothing
         ' The state file is read first. A file that parses but carries no summary falls
         ' through, to be rebuilt with its status fields kept.
         If File.Exists(statePathText) Then
@@ -1417,11 +1417,11 @@ Public NotInheritable Class VelratoOfflineStore
         End If
         ' A state file is derived data: rebuilt from a valid doc, keeping any status fields
         ' already read. Without a valid doc the read state (or an empty one) is returned.
-        Dim doc As VelratoOfflineEntry = Nothing
+        Dim doc As SilaOfflineEntry = Nothing
         ' The summary always comes from the doc. Status fields survive only from a state that
         ' parsed; a state moved to corrupt/ is rebuilt with default status.
         If File.Exists(DocPath(seq)) AndAlso TryLoadDoc(DocPath(seq), seq, doc) Then
-            Dim rebuilt As VelratoOfflineStateInfo = StateFor(doc)
+            Dim rebuilt As SilaOfflineStateInfo = StateFor(doc)
             If info IsNot Nothing Then
                 rebuilt.State = info.State
                 rebuilt.ResultCode = info.ResultCode
@@ -1437,14 +1437,14 @@ Public NotInheritable Class VelratoOfflineStore
         End If
         ' Without a valid doc, the result has no summary: either the read state or an empty
         ' info holding only the seq.
-        Return If(info IsNot Nothing, info, New VelratoOfflineStateInfo() With {.Seq = seq})
+        Return If(info IsNot Nothing, info, New SilaOfflineStateInfo() With {.Seq = seq})
     End Function
 
     ''' <summary>
     ''' One info per capture with a summary, ascending by seq. A summary cache keyed by file
     ''' length and write time speeds this up; the state files remain the authority.
     ''' </summary>
-    Public Function ListStates() As List(Of VelratoOfflineStateInfo)
+    Public Function ListStates() As List(Of SilaOfflineStateInfo)
         SyncLock _gate
             EnsureUsable()
             HealIfNeeded()
@@ -1464,7 +1464,7 @@ Public NotInheritable Class VelratoOfflineStore
                 If mn.Success AndAlso mn.Groups(2).Value = _device.DeviceCode Then seqs.Add(Long.Parse(mn.Groups(1).Value, CultureInfo.InvariantCulture))
             Next
 
-            Dim result As New List(Of VelratoOfflineStateInfo)(seqs.Count)
+            Dim result As New List(Of SilaOfflineStateInfo)(seqs.Count)
             Dim nextItems As New List(Of SummaryCacheItem)(seqs.Count)
             Dim cacheStale As Boolean = cache Is Nothing
             Dim reused As Integer = 0
@@ -1481,7 +1481,7 @@ Public NotInheritable Class VelratoOfflineStore
                     Continue For
                 End If
                 cacheStale = True
-                Dim info As VelratoOfflineStateInfo = ReadState(seq)
+                Dim info As SilaOfflineStateInfo = ReadState(seq)
                 If info.HasSummary Then
                     Dim current As New FileInfo(StatePath(seq))
                     result.Add(info)
@@ -1495,7 +1495,7 @@ Public NotInheritable Class VelratoOfflineStore
             ' Pending marks are overlaid only after the cache is written, so a mark not yet on
             ' disk never enters the cache file.
             If _pendingVoidMarks.Count > 0 Then
-                For Each listed As VelratoOfflineStateInfo In result
+                For Each listed As SilaOfflineStateInfo In result
                     OverlayPendingMark(listed)
                 Next
             End If
@@ -1514,7 +1514,7 @@ Public NotInheritable Class VelratoOfflineStore
             Dim result As New Dictionary(Of Long, SummaryCacheItem)()
             For Each entry As JObject In DirectCast(jo("items"), JArray)
                 Dim seq As Long = entry.Value(Of Long)("seq")
-                Dim info As VelratoOfflineStateInfo = ParseStateObject(seq, entry)
+                Dim info As SilaOfflineStateInfo = ParseStateObject(seq, entry)
                 ' One cached item without a summary discards the whole cache.
                 If Not info.HasSummary Then Return Nothing
                 result(seq) = New SummaryCacheItem() With {.Info = info, .Length = entry.Value(Of Long)("len"), .Ticks = entry.Value(Of Long)("ticks")}
@@ -1548,38 +1548,38 @@ Public NotInheritable Class VelratoOfflineStore
     End Sub
 
     Private NotInheritable Class SummaryCacheItem
-        Public Info As VelratoOfflineStateInfo
+        Public Info As SilaOfflineStateInfo
         Public Length As Long
         Public Ticks As Long
     End Class
 
     ''' <summary>Every pending valid entry joined with its state, ascending by seq.</summary>
-    Public Iterator Function Pending() As IEnumerable(Of VelratoOfflineStoredEntry)
+    Public Iterator Function Pending() As IEnumerable(Of SilaOfflineStoredEntry)
         ' No lock is held across yields. ListStates and ReadEntry each take _gate on their
         ' own.
-        For Each info As VelratoOfflineStateInfo In ListStates()
+        For Each info As SilaOfflineStateInfo In ListStates()
             ' The listed status may be cached. Each entry is read again, and its status
             ' checked again, before it is yielded.
             If info.State <> "pending" Then Continue For
-            Dim stored As VelratoOfflineStoredEntry = ReadEntry(info.Seq)
+            Dim stored As SilaOfflineStoredEntry = ReadEntry(info.Seq)
             If stored Is Nothing OrElse stored.State.State <> "pending" Then Continue For
             Yield stored
         Next
     End Function
 
     ''' <summary>One entry of the store by its seq, joined with its state.</summary>
-    Public Function ReadEntry(seq As Long) As VelratoOfflineStoredEntry
+    Public Function ReadEntry(seq As Long) As SilaOfflineStoredEntry
         SyncLock _gate
             EnsureUsable()
             ' A seq below 1 or without a doc reads as absent. An invalid doc is quarantined
             ' and also reads as absent.
             If seq < 1 OrElse Not File.Exists(DocPath(seq)) Then Return Nothing
-            Dim e As VelratoOfflineEntry = Nothing
+            Dim e As SilaOfflineEntry = Nothing
             If Not TryLoadDoc(DocPath(seq), seq, e) Then Return Nothing
             ' the stored state with any pending void mark overlaid
-            Dim info As VelratoOfflineStateInfo = ReadState(seq)
+            Dim info As SilaOfflineStateInfo = ReadState(seq)
             OverlayPendingMark(info)
-            Return New VelratoOfflineStoredEntry() With {.Entry = e, .State = info}
+            Return New SilaOfflineStoredEntry() With {.Entry = e, .State = info}
         End SyncLock
     End Function
 
@@ -1597,7 +1597,7 @@ Public NotInheritable Class VelratoOfflineStore
             If Not File.Exists(DocPath(seq)) Then Throw New ArgumentException("no such entry")
             ' ReadState keeps the summary and void mark, so only the four status fields
             ' change.
-            Dim info As VelratoOfflineStateInfo = ReadState(seq)
+            Dim info As SilaOfflineStateInfo = ReadState(seq)
             info.State = state
             info.ResultCode = If(resultCode, String.Empty)
             info.OfficialNo = If(officialNo, String.Empty)
@@ -1650,10 +1650,10 @@ Public NotInheritable Class VelratoOfflineStore
         End SyncLock
     End Function
 
-    Private Function BuildFile(entries As IEnumerable(Of VelratoOfflineEntry)) As Byte()
+    Private Function BuildFile(entries As IEnumerable(Of SilaOfflineEntry)) As Byte()
         Dim dev As DeviceData = EnsureUsable()
         Dim arr As New JArray()
-        For Each e As VelratoOfflineEntry In entries
+        For Each e As SilaOfflineEntry In entries
             arr.Add(e.ToJObject())
         Next
         Dim root As New JObject()
@@ -1683,20 +1683,20 @@ Public NotInheritable Class VelratoOfflineStore
     End Function
 
     ''' <summary>Builds a signed, encrypted .sof bundle of the given entries.</summary>
-    Public Function Export(entries As IEnumerable(Of VelratoOfflineEntry)) As Byte()
+    Public Function Export(entries As IEnumerable(Of SilaOfflineEntry)) As Byte()
         SyncLock _gate
             If entries Is Nothing Then Throw New ArgumentException("entries")
             Return BuildFile(entries)
         End SyncLock
     End Function
 
-    Private Function MirrorPath(entry As VelratoOfflineEntry) As String
+    Private Function MirrorPath(entry As SilaOfflineEntry) As String
         Return Path.Combine(MirrorFolder, entry.Seq.ToString(CultureInfo.InvariantCulture) & "-" & entry.Device & ".sof")
     End Function
 
     ' Writes the .sof copy of one entry into the mirror folder. False when no mirror is
     ' configured, the folder does not exist, or the write fails for any reason.
-    Private Function TryWriteMirror(entry As VelratoOfflineEntry) As Boolean
+    Private Function TryWriteMirror(entry As SilaOfflineEntry) As Boolean
         Dim folder As String = MirrorFolder
         If String.IsNullOrWhiteSpace(folder) Then Return False
         Try
@@ -1705,7 +1705,7 @@ Public NotInheritable Class VelratoOfflineStore
             If Not Directory.Exists(folder) Then Return False
             ' The target is outside the store root, so WriteAtomic does not copy it again to
             ' the file mirrors.
-            WriteAtomic(MirrorPath(entry), BuildFile(New VelratoOfflineEntry() {entry}), False, Nothing, Nothing)
+            WriteAtomic(MirrorPath(entry), BuildFile(New SilaOfflineEntry() {entry}), False, Nothing, Nothing)
             Return True
         Catch ex As Exception
             Return False
@@ -1722,11 +1722,11 @@ Public NotInheritable Class VelratoOfflineStore
             EnsureUsable()
             If String.IsNullOrWhiteSpace(MirrorFolder) OrElse Not Directory.Exists(MirrorFolder) Then Return 0
             Dim done As Integer = 0
-            For Each info As VelratoOfflineStateInfo In ListStates()
+            For Each info As SilaOfflineStateInfo In ListStates()
                 ' Entries whose state already records a mirror copy are skipped. Each new copy
                 ' is recorded in that entry's state file.
                 If info.MirrorWritten Then Continue For
-                Dim stored As VelratoOfflineStoredEntry = ReadEntry(info.Seq)
+                Dim stored As SilaOfflineStoredEntry = ReadEntry(info.Seq)
                 If stored IsNot Nothing AndAlso TryWriteMirror(stored.Entry) Then
                     info.MirrorWritten = True
                     WriteState(info.Seq, info, Nothing, Nothing)
@@ -1742,8 +1742,8 @@ Public NotInheritable Class VelratoOfflineStore
     ''' checked first, then every entry of the bundle gets its full seal check. Any single
     ''' failure yields a status naming the problem and no entries.
     ''' </summary>
-    Public Shared Function ReadEnvelope(fileBytes As Byte(), companyPrivateKey As String, devicePublicKey As String) As VelratoOfflineEnvelopeResult
-        Dim result As New VelratoOfflineEnvelopeResult()
+    Public Shared Function ReadEnvelope(fileBytes As Byte(), companyPrivateKey As String, devicePublicKey As String) As SilaOfflineEnvelopeResult
+        Dim result As New SilaOfflineEnvelopeResult()
         ' 10 bytes is the smallest possible header: 4 marker bytes, 4 length bytes and 2
         ' signature-length bytes.
         If fileBytes Is Nothing OrElse fileBytes.Length < 10 OrElse fileBytes(0) <> &H53 OrElse fileBytes(1) <> &H4F OrElse fileBytes(2) <> &H46 OrElse fileBytes(3) <> 1 Then
@@ -1791,7 +1791,7 @@ Public NotInheritable Class VelratoOfflineStore
             ' Each entry is re-serialised canonically, parsed, tied to the bundle's device
             ' code and seal-checked on its own. One failure empties the result.
             For Each tok As JToken In arr
-                Dim e As VelratoOfflineEntry = Nothing
+                Dim e As SilaOfflineEntry = Nothing
                 Dim problem As String = String.Empty
                 If Not VelratoOfflineSeal.TryParse(VelratoOfflineCanonicalJson.Write(tok), e, problem) OrElse e.Device <> dev OrElse Not VelratoOfflineSeal.VerifyEntry(e, devicePublicKey).Ok Then
                     result.Entries.Clear()

@@ -46,7 +46,7 @@ Public NotInheritable Class VelratoOfflineSync
             If VelratoHeadlessCompanyHost.IsHeadless Then Return "headless"
             If Not IsEnabled(connectionString) Then Return "off"
 
-            Dim repo As New VelratoWebRepository(connectionString, actor)
+            Dim repo As New SilaWebRepository(connectionString, actor)
             ' A fresh install returns "installed" without the hash comparison below.
             If Not repo.IsInstalled() Then
                 If Not repo.CanAdminister() Then Return "notinstalled"
@@ -219,7 +219,7 @@ Public NotInheritable Class VelratoOfflineSync
             Using connection = New SqlConnection(connectionString)
                 connection.Open()
                 For Each stored In store.Pending()
-                    Dim entry As VelratoOfflineEntry = stored.Entry
+                    Dim entry As SilaOfflineEntry = stored.Entry
                     Try
                         ' The local void flag is deposited together with the entry.
                         Dim answer As String = Submit(connection, deviceKey, entry, stored.State.Voided)
@@ -286,7 +286,7 @@ Public NotInheritable Class VelratoOfflineSync
     '''   sendDepositClock = False omits the deposit time.
     ''' </summary>
     Friend Shared Function Submit(ByVal connection As SqlConnection, ByVal deviceKey As Guid,
-                                  ByVal entry As VelratoOfflineEntry, ByVal voided As Boolean,
+                                  ByVal entry As SilaOfflineEntry, ByVal voided As Boolean,
                                   Optional sendDepositClock As Boolean = True) As String
         Using command = New SqlCommand("velrato_web.v1_desktop_submit", connection)
             command.CommandType = CommandType.StoredProcedure
@@ -364,7 +364,7 @@ Public NotInheritable Class VelratoOfflineSync
         Dim result As New VelratoOfflineProcessResult
         Using connection = New SqlConnection(connectionString)
             connection.Open()
-            If Not VelratoWebRepository.Ready(connection, Nothing) Then
+            If Not SilaWebRepository.Ready(connection, Nothing) Then
                 result.Status = "notready"
                 Return result
             End If
@@ -443,7 +443,7 @@ Public NotInheritable Class VelratoOfflineSync
             Return result
         End If
 
-        Dim pending As New List(Of VelratoOfflineStateInfo)
+        Dim pending As New List(Of SilaOfflineStateInfo)
         For Each st In store.ListStates()
             ' Locally failed entries are asked again, because the server's later answer can
             ' overwrite them.
@@ -460,9 +460,9 @@ Public NotInheritable Class VelratoOfflineSync
                 ' Chunks of StatusChunk rows: 450 pending entries are sent as 200, 200 and 50 from
                 ' offsets 0, 200 and 400.
                 For offset As Integer = 0 To pending.Count - 1 Step StatusChunk
-                    Dim chunk As List(Of VelratoOfflineStateInfo) = pending.GetRange(offset, Math.Min(StatusChunk, pending.Count - offset))
+                    Dim chunk As List(Of SilaOfflineStateInfo) = pending.GetRange(offset, Math.Min(StatusChunk, pending.Count - offset))
                     Dim ids As New JArray()
-                    Dim byRequest As New Dictionary(Of Guid, VelratoOfflineStateInfo)
+                    Dim byRequest As New Dictionary(Of Guid, SilaOfflineStateInfo)
                     For Each st In chunk
                         ids.Add(New JValue(st.RequestId))
                         ' If two entries share a request ID, the later one wins.
@@ -481,7 +481,7 @@ Public NotInheritable Class VelratoOfflineSync
                         End Using
                     End Using
                     For Each row As DataRow In table.Rows
-                        Dim current As VelratoOfflineStateInfo = Nothing
+                        Dim current As SilaOfflineStateInfo = Nothing
                         ' Rows whose RequestID was not asked for in this chunk are ignored.
                         If byRequest.TryGetValue(CType(row("RequestID"), Guid), current) Then
                             Apply(store, current, row, result)
@@ -498,7 +498,7 @@ Public NotInheritable Class VelratoOfflineSync
         Return result
     End Function
 
-    Private Shared Sub Apply(ByVal store As VelratoOfflineStore, ByVal st As VelratoOfflineStateInfo,
+    Private Shared Sub Apply(ByVal store As VelratoOfflineStore, ByVal st As SilaOfflineStateInfo,
                              ByVal row As DataRow, ByVal result As VelratoOfflineReadResult)
         Dim state As String = Convert.ToString(row("State"), CultureInfo.InvariantCulture)
         Dim resultCode As String = If(IsDBNull(row("ResultCode")), "", Convert.ToString(row("ResultCode"), CultureInfo.InvariantCulture))
@@ -507,7 +507,7 @@ Public NotInheritable Class VelratoOfflineSync
         ApplyAnswer(store, st, state, resultCode, errorCode, number, result)
     End Sub
 
-    Friend Shared Sub ApplyAnswer(ByVal store As VelratoOfflineStore, ByVal st As VelratoOfflineStateInfo,
+    Friend Shared Sub ApplyAnswer(ByVal store As VelratoOfflineStore, ByVal st As SilaOfflineStateInfo,
                                   ByVal state As String, ByVal resultCode As String,
                                   ByVal errorCode As String, ByVal number As String,
                                   ByVal result As VelratoOfflineReadResult)

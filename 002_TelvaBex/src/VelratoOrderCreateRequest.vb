@@ -1,7 +1,7 @@
 Public NotInheritable Class VelratoOrderCreateRequest
     Public Property SourceDocType As Long
     Public Property SourceFatoraID As Long
-    Public Property Kind As VelratoDocumentLinkKind
+    Public Property Kind As SilaDocumentLinkKind
     ''' <summary>
     ''' Basis is Auto unless the caller sets it. Both dictionaries start as Nothing, and the
     ''' nullable date and byte start without a value.

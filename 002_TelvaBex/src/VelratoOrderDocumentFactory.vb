@@ -20,13 +20,13 @@ Public NotInheritable Class VelratoOrderDocumentFactory
     Private Shared ReadOnly IncomingTypes As Integer() = {2, 3, 6, 13, 16, 18}
 
     ''' <summary>نوع دفتر المستند الهدف بحسب نوع دفتر المصدر ونوع الرابط.</summary>
-    Public Shared Function TargetBookType(ByVal sourceBookType As Integer, ByVal kind As VelratoDocumentLinkKind) As Integer
+    Public Shared Function TargetBookType(ByVal sourceBookType As Integer, ByVal kind As SilaDocumentLinkKind) As Integer
         Select Case kind
-            Case VelratoDocumentLinkKind.Fulfil
+            Case SilaDocumentLinkKind.Fulfil
                 Return VelratoOrderWorkflowChain.FulfilTargetType(sourceBookType)
-            Case VelratoDocumentLinkKind.Bill
+            Case SilaDocumentLinkKind.Bill
                 Return VelratoOrderWorkflowChain.BillTargetType(sourceBookType)
-            Case VelratoDocumentLinkKind.Produce
+            Case SilaDocumentLinkKind.Produce
                 ' Production is possible only from book type 17, into type 16. Anything else
                 ' yields 0, which CreateFromSource refuses.
                 Return If(sourceBookType = 17, 16, 0)
@@ -165,7 +165,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
 
         ' The source is locked before its remaining quantities are read and consumed below.
         VelratoOrderWorkflowSql.LockDocument(connection, transaction, request.SourceDocType, request.SourceFatoraID)
-        Dim sourceBook As VelratoOrderWorkflowBook = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, request.SourceDocType)
+        Dim sourceBook As SilaOrderWorkflowBook = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, request.SourceDocType)
 
         Dim expectedBookType As Integer = TargetBookType(sourceBook.BookType, request.Kind)
         ' UPDLOCK with HOLDLOCK keeps the target sheet row locked until the transaction ends.
@@ -196,12 +196,12 @@ Public NotInheritable Class VelratoOrderDocumentFactory
 
         ' A fulfilment is refused once a live LinkKind 2 invoice in a stock-moving book of type 1
         ' or 2 exists for the order.
-        If request.Kind = VelratoDocumentLinkKind.Fulfil AndAlso BilledWithStockMovingInvoice(connection, transaction, request.SourceDocType, request.SourceFatoraID) Then
+        If request.Kind = SilaDocumentLinkKind.Fulfil AndAlso BilledWithStockMovingInvoice(connection, transaction, request.SourceDocType, request.SourceFatoraID) Then
             result.Message = "فاتورة هذا الأمر حرّكت المخزون بنفسها؛ لا يلزم إذن استلام/تسليم له."
             Return result
         End If
 
-        If request.Kind = VelratoDocumentLinkKind.Bill Then
+        If request.Kind = SilaDocumentLinkKind.Bill Then
             ' The target book's StopStock flag must equal stopNeeded exactly. It is needed when
             ' the order uses permits or the effective basis is Received.
             Dim stopNeeded As Boolean = BillBookNeedsStopStock(request.Basis, sourceBook.BillingPolicy,
@@ -234,7 +234,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         Dim productionStoreId As Long = 0
         ' طريقة تقييم الإنتاج من إعدادات النظام: 2 = سعر الأمر، وغيرها = تكلفة الصنف.
         Dim productionValuation As Integer = 1
-        If request.Kind = VelratoDocumentLinkKind.Produce Then
+        If request.Kind = SilaDocumentLinkKind.Produce Then
             If sourceBook.BookType <> 17 Then
                 result.Message = "يُسجَّل إنتاج المنتجات من أمر البيع فقط."
                 Return result
@@ -243,7 +243,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
                 result.Message = "أوامر العمل من أمر البيع غير مفعّلة لهذه الشركة؛ فعّلها في «إعدادات النظام» أولًا."
                 Return result
             End If
-            Dim produceSettings As VelratoOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Read(connection, transaction)
+            Dim produceSettings As SilaOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Read(connection, transaction)
             productionValuation = produceSettings.ProductionValuation
             ' A ProductionSheet of 0 leaves any type-16 book acceptable.
             If produceSettings.ProductionSheet > 0 AndAlso produceSettings.ProductionSheet <> request.TargetSheetID Then
@@ -268,8 +268,8 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         End If
 
         ' فوترة أمر البيع مع تقييم الإنتاج بسعر الأمر تتطلب تسعير كل الأصناف أولًا.
-        If request.Kind = VelratoDocumentLinkKind.Bill AndAlso sourceBook.BookType = 17 Then
-            Dim wfSettings As VelratoOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Read(connection, transaction)
+        If request.Kind = SilaDocumentLinkKind.Bill AndAlso sourceBook.BookType = 17 Then
+            Dim wfSettings As SilaOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Read(connection, transaction)
             ' Applies only when work orders are active and valuation is 2. NeedsPricing tells the
             ' caller to send the user to pricing.
             If VelratoOrderWorkflowSettings.WorkOrdersActive(wfSettings) AndAlso wfSettings.ProductionValuation = 2 AndAlso
@@ -291,7 +291,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
                 ToList()
         End If
         ' إن لم يبق شيء وطلب المستخدم التجاوز: تُستعمل سطور الأمر نفسها لإذن إضافي.
-        If remaining.Count = 0 AndAlso request.BeyondRemaining AndAlso request.Kind = VelratoDocumentLinkKind.Fulfil AndAlso request.LineQuantities Is Nothing Then
+        If remaining.Count = 0 AndAlso request.BeyondRemaining AndAlso request.Kind = SilaDocumentLinkKind.Fulfil AndAlso request.LineQuantities Is Nothing Then
             remaining = VelratoOrderFulfilmentService.OrderedLinesForExtra(connection, transaction, request.SourceDocType, request.SourceFatoraID)
         End If
         If remaining.Count = 0 Then
@@ -349,7 +349,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         Dim documentCurrencyRate As Decimal = sourceCurrencyRate
         Dim baseCurrencyId As Long = 0
         ' استلام الإنتاج يُقوَّم بعملة الأساس بسعر صرف 1.
-        If request.Kind = VelratoDocumentLinkKind.Produce Then
+        If request.Kind = SilaDocumentLinkKind.Produce Then
             ' Production is valued in base currency at rate 1, whatever the order's currency.
             documentCurrencyRate = 1D
             baseCurrencyId = VelratoAccountTransactionService.BaseCurrencyId(connection, transaction)
@@ -371,7 +371,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         ' A TreeID in the request overrides the source's, for both price lookup and header.
         Dim targetTreeId As Long = If(request.TreeID > 0, request.TreeID, ToLong(Cell(source, "TreeID")))
         ' أمر من طلب توريد: السعر المتفق عليه من قائمة أسعار المورد.
-        Dim priceFromList As Boolean = request.Kind = VelratoDocumentLinkKind.OrderFromRequest AndAlso targetBook = 18 AndAlso targetTreeId > 0
+        Dim priceFromList As Boolean = request.Kind = SilaDocumentLinkKind.OrderFromRequest AndAlso targetBook = 18 AndAlso targetTreeId > 0
         Dim currencyId As Long = ToLong(Cell(source, "CurrID"))
 
         Dim costByLine As New Dictionary(Of Long, Decimal)()
@@ -379,7 +379,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         ' Invoice of book type 1 on the effective Received basis. Each order line's cost is the
         ' quantity-weighted ItemCost of its LinkKind 1 lines in approved, live documents of book
         ' type 15. Example: 4 at 10 and 6 at 15 give (40 + 90) / 10 = 13.
-        If request.Kind = VelratoDocumentLinkKind.Bill AndAlso targetBook = 1 AndAlso VelratoOrderFulfilmentService.EffectiveBasis(sourceBook.BillingPolicy, request.Basis) = VelratoOrderBillBasis.Received Then
+        If request.Kind = SilaDocumentLinkKind.Bill AndAlso targetBook = 1 AndAlso VelratoOrderFulfilmentService.EffectiveBasis(sourceBook.BillingPolicy, request.Basis) = VelratoOrderBillBasis.Received Then
             ' فاتورة الكميات المستلَمة: تكلفة كل سطر هي المتوسط المرجح بالكمية من أذون الاستلام المعتمدة.
             Dim originClause As String = If(TableColumns(connection, transaction, "TblDocumentLink").Contains("Origin"), " AND ISNULL(k.Origin,0)=0", "")
             For Each costRow As DataRow In VelratoOrderWorkflowSql.Query(connection, transaction,
@@ -412,7 +412,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             Dim price As Decimal = ToDec(Cell(sourceRow, "CurrSar"))
             Dim priceMatched As Boolean = False
             Dim lineItemCost As Decimal = 0D
-            If request.Kind = VelratoDocumentLinkKind.Produce Then
+            If request.Kind = SilaDocumentLinkKind.Produce Then
                 If productionValuation = 2 Then
                     ' تقييم بسعر الأمر: التكلفة هي السعر بعملة الأساس مقسومًا على معامل الوحدة.
                     Dim orderCost As Decimal = Math.Round(price * sourceCurrencyRate / factor, 6)
@@ -480,7 +480,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
                     newLine("ItemCost") = cost
                 End If
             End If
-            If request.Kind = VelratoDocumentLinkKind.Produce Then
+            If request.Kind = SilaDocumentLinkKind.Produce Then
                 ' سطر استلام الإنتاج: التكلفة المحسوبة أعلاه بعملة الأساس، مختومًا برأس أمر العمل.
                 newLine("ItemCost") = lineItemCost
                 newLine("CurrID") = baseCurrencyId
@@ -508,7 +508,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             newLine("HideRow") = 0
             newLine("SlahiaDate") = DBNull.Value
             ' ترحيل تاريخ التسليم المتوقع إلى سطر الأمر الناشئ عن طلب توريد.
-            If request.ExpectedDate.HasValue AndAlso request.Kind = VelratoDocumentLinkKind.OrderFromRequest Then
+            If request.ExpectedDate.HasValue AndAlso request.Kind = SilaDocumentLinkKind.OrderFromRequest Then
                 newLine("ExpectedDate") = request.ExpectedDate.Value.Date
             End If
 
@@ -527,7 +527,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         ' The discount is prorated by value. Example: a source total of 1000 with 50 discount and
         ' new lines worth 400 gives 50 × 0.4 = 20. The ratio is capped at 1. There is no discount
         ' for production, or when explicit line prices are given.
-        Dim newDisc As Decimal = If(request.Kind <> VelratoDocumentLinkKind.Produce AndAlso sourceGrand > 0D AndAlso sourceDisc > 0D AndAlso request.LinePrices Is Nothing,
+        Dim newDisc As Decimal = If(request.Kind <> SilaDocumentLinkKind.Produce AndAlso sourceGrand > 0D AndAlso sourceDisc > 0D AndAlso request.LinePrices Is Nothing,
                                     Math.Round(sourceDisc * Math.Min(1D, changedLines / sourceGrand), 3), 0D)
         Dim newAfter As Decimal = changedLines - newDisc
 
@@ -572,7 +572,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         master("SaveUser") = actor
         master("SaveDate") = now.Date
         master("SaveTime") = now.ToString("HH:mm:ss", CultureInfo.InvariantCulture)
-        If request.Kind = VelratoDocumentLinkKind.Produce Then
+        If request.Kind = SilaDocumentLinkKind.Produce Then
             ' استلام الإنتاج على الحساب المقابل المحدد في الإعدادات وبعملة الأساس.
             master("TreeID") = VelratoOrderWorkOrderService.CreditTreeOf(connection, transaction)
             master("GarmetraAmalID") = productionRunId
@@ -581,12 +581,12 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             master("CurrID") = baseCurrencyId
             master("CurrSarf") = 1D
         End If
-        If request.Kind = VelratoDocumentLinkKind.Fulfil OrElse request.Kind = VelratoDocumentLinkKind.Bill Then
+        If request.Kind = SilaDocumentLinkKind.Fulfil OrElse request.Kind = SilaDocumentLinkKind.Bill Then
             ' ربط رأس المستند بالأمر المصدر.
             master("FatoraGarmetraPayShraType") = If(sourceBook.BookType = 18, 1, 0)
             master("FatoraGarmetraPayShraID") = request.SourceFatoraID
             master("FatoraGarmetraDocumentType") = request.SourceDocType
-        ElseIf request.Kind = VelratoDocumentLinkKind.Produce Then
+        ElseIf request.Kind = SilaDocumentLinkKind.Produce Then
             master("FatoraGarmetraPayShraType") = 0
             master("FatoraGarmetraPayShraID") = 0
             master("FatoraGarmetraDocumentType") = 0
@@ -595,10 +595,10 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         End If
 
         Insert(connection, transaction, "TblFatora", master, masterColumns, Nothing)
-        Dim links As New List(Of VelratoDocumentLink)()
+        Dim links As New List(Of SilaDocumentLink)()
         For index As Integer = 0 To newLines.Count - 1
             Dim targetLineId As Long = ToLong(Insert(connection, transaction, "TblFatoraHaraka", newLines(index), lineColumns, "IDNumber"))
-            links.Add(New VelratoDocumentLink() With {
+            links.Add(New SilaDocumentLink() With {
                 .SourceDocType = request.SourceDocType,
                 .SourceFatoraID = request.SourceFatoraID,
                 .SourceLineID = planned(index).Key,
@@ -612,7 +612,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
 
         ' Any outcome other than Recorded throws. The header and lines already inserted are then
         ' undone only by the caller's transaction.
-        Dim linkResult As VelratoDocumentLinkResult = VelratoDocumentLinkService.RecordLinks(connection, transaction, links, actor, canExecute)
+        Dim linkResult As SilaDocumentLinkResult = VelratoDocumentLinkService.RecordLinks(connection, transaction, links, actor, canExecute)
         If linkResult.Outcome <> VelratoDocumentLinkOutcome.Recorded Then Throw New InvalidOperationException(
             If(linkResult.Message = String.Empty, "تعذر ربط المستند بالأمر.", linkResult.Message))
 
@@ -635,12 +635,12 @@ Public NotInheritable Class VelratoOrderDocumentFactory
                                                ByVal orderDocType As Long, ByVal orderFatoraId As Long, ByVal actor As Long) As VelratoOrderCreateResult
         VelratoOrderWorkflowSql.RequireTransaction(connection, transaction)
         Dim result As New VelratoOrderCreateResult()
-        Dim settings As VelratoOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Read(connection, transaction)
+        Dim settings As SilaOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Read(connection, transaction)
         ' Both the workflow and AutoPermit must be enabled. Otherwise an empty result is returned
         ' without a message.
         If Not settings.Enabled OrElse Not settings.AutoPermit Then Return result
 
-        Dim orderBook As VelratoOrderWorkflowBook = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType)
+        Dim orderBook As SilaOrderWorkflowBook = VelratoOrderWorkflowSettings.ReadBook(connection, transaction, orderDocType)
         If Not orderBook.Exists OrElse Not orderBook.InWorkflow OrElse Not VelratoOrderWorkflowChain.IsOrderType(orderBook.BookType) Then
             Return result
         End If
@@ -664,7 +664,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
 
         ' عدم وجود بقايا متبقية في الأمر يكفي لعدم إنشاء إذن تلقائي فارغ.
         If VelratoOrderFulfilmentService.RemainingLinesForTarget(connection, transaction, orderDocType, orderFatoraId,
-                                                              VelratoDocumentLinkKind.Fulfil, VelratoOrderBillBasis.Auto).Count = 0 Then
+                                                              SilaDocumentLinkKind.Fulfil, VelratoOrderBillBasis.Auto).Count = 0 Then
             Return result
         End If
 
@@ -704,7 +704,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         Dim request As New VelratoOrderCreateRequest() With {
             .SourceDocType = orderDocType,
             .SourceFatoraID = orderFatoraId,
-            .Kind = VelratoDocumentLinkKind.Fulfil,
+            .Kind = SilaDocumentLinkKind.Fulfil,
             .TargetSheetID = targetBook.SheetID
         }
         ' canExecute always returns true here, so the automatic permit is recorded without a
@@ -719,17 +719,17 @@ Public NotInheritable Class VelratoOrderDocumentFactory
     Public Shared Function ResyncTargetLinks(ByVal connection As SqlConnection, ByVal transaction As SqlTransaction,
                                              ByVal targetDocType As Long, ByVal targetFatoraId As Long,
                                              ByVal actor As Long,
-                                             Optional ByVal canExecute As Func(Of String, Boolean) = Nothing) As VelratoDocumentLinkResult
+                                             Optional ByVal canExecute As Func(Of String, Boolean) = Nothing) As SilaDocumentLinkResult
         VelratoOrderWorkflowSql.RequireTransaction(connection, transaction)
 
-        Dim result As New VelratoDocumentLinkResult() With {.Outcome = VelratoDocumentLinkOutcome.NothingToRecord}
+        Dim result As New SilaDocumentLinkResult() With {.Outcome = VelratoDocumentLinkOutcome.NothingToRecord}
         If Not VelratoOrderWorkflowSettings.IsActiveFor(connection, transaction, targetDocType) Then
             result.Outcome = VelratoDocumentLinkOutcome.WorkflowOff
             Return result
         End If
 
         ' A target with no links is left alone, so its lines are never linked here.
-        Dim existing As List(Of VelratoDocumentLink) = VelratoDocumentLinkService.LinksOfTarget(connection, transaction, targetDocType, targetFatoraId, False)
+        Dim existing As List(Of SilaDocumentLink) = VelratoDocumentLinkService.LinksOfTarget(connection, transaction, targetDocType, targetFatoraId, False)
         If existing.Count = 0 Then Return result
         Dim targetLines As Dictionary(Of Long, TargetLine) = VelratoOrderWorkflowSql.Query(connection, transaction,
             "SELECT IDNumber,ISNULL(h.ItemID,0) AS ItemID,ISNULL(h.ItemName,N'') AS ItemName," &
@@ -742,13 +742,13 @@ Public NotInheritable Class VelratoOrderDocumentFactory
                                                      .BaseQty = ToDec(row("BaseQty"))})
 
         ' توزيع كمية كل سطر هدف على روابطه القائمة بترتيبها.
-        Dim wanted As New List(Of VelratoDocumentLink)()
+        Dim wanted As New List(Of SilaDocumentLink)()
         For Each targetGroup In existing.GroupBy(Function(item) New With {Key item.TargetLineID, Key item.Kind})
             Dim line As TargetLine = Nothing
             ' Links whose target line is gone or has no positive quantity are left out of wanted,
             ' so the re-record drops them.
             If Not targetLines.TryGetValue(targetGroup.Key.TargetLineID, line) OrElse line.BaseQty <= 0D Then Continue For
-            Dim sourceLinks As List(Of VelratoDocumentLink) = targetGroup.OrderBy(Function(item) item.LinkID).ToList()
+            Dim sourceLinks As List(Of SilaDocumentLink) = targetGroup.OrderBy(Function(item) item.LinkID).ToList()
             ' A single link takes the whole current line quantity, even when that is more than
             ' before.
             If sourceLinks.Count = 1 Then
@@ -760,7 +760,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             ' quantity. Example: links of 4 and 6 with the line now 7 give 4 and 3. With the line
             ' now 12 they give 4 and 6, and the extra 2 is not linked.
             Dim rest As Decimal = line.BaseQty
-            For Each link As VelratoDocumentLink In sourceLinks
+            For Each link As SilaDocumentLink In sourceLinks
                 Dim part As Decimal = Math.Min(rest, link.Qty)
                 If part > 0D Then wanted.Add(CopyLink(link, part))
                 rest -= part
@@ -790,7 +790,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
            wanted.All(Function(item) existing.Any(Function(old) old.SourceLineID = item.SourceLineID AndAlso
                                                                 old.TargetLineID = item.TargetLineID AndAlso
                                                                 old.Kind = item.Kind AndAlso old.Qty = item.Qty)) Then
-            For Each sourceGroup In existing.Select(Function(item) New VelratoDocumentKey(item.SourceDocType, item.SourceFatoraID)).Distinct()
+            For Each sourceGroup In existing.Select(Function(item) New SilaDocumentKey(item.SourceDocType, item.SourceFatoraID)).Distinct()
                 VelratoOrderStateService.Recalculate(connection, transaction, sourceGroup.DocType, sourceGroup.FatoraID)
             Next
             result.Outcome = VelratoDocumentLinkOutcome.Recorded
@@ -817,7 +817,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             result.Outcome = VelratoDocumentLinkOutcome.Removed
             Return result
         End If
-        Dim linkResult As VelratoDocumentLinkResult = VelratoDocumentLinkService.RecordLinks(connection, transaction, wanted, actor, canExecute)
+        Dim linkResult As SilaDocumentLinkResult = VelratoDocumentLinkService.RecordLinks(connection, transaction, wanted, actor, canExecute)
         ' Failure returns RecordLinks' own result, after restoring the old links.
         If linkResult.Outcome <> VelratoDocumentLinkOutcome.Recorded Then transaction.Rollback("OrderWfResync")
         Return linkResult
@@ -843,19 +843,19 @@ Public NotInheritable Class VelratoOrderDocumentFactory
 
         ' Sources are locked in a fixed DocType, then FatoraID order, so concurrent callers take
         ' the locks in the same sequence.
-        For Each source As VelratoDocumentKey In VelratoDocumentLinkService.LinksOfTarget(
+        For Each source As SilaDocumentKey In VelratoDocumentLinkService.LinksOfTarget(
             connection, transaction, targetDocType, targetFatoraId, False).
-            Select(Function(item) New VelratoDocumentKey(item.SourceDocType, item.SourceFatoraID)).
+            Select(Function(item) New SilaDocumentKey(item.SourceDocType, item.SourceFatoraID)).
             Distinct().OrderBy(Function(item) item.DocType).ThenBy(Function(item) item.FatoraID)
             VelratoOrderWorkflowSql.LockDocument(connection, transaction, source.DocType, source.FatoraID)
             VelratoOrderStateService.Recalculate(connection, transaction, source.DocType, source.FatoraID)
         Next
 
         ' حالات أوامر العمل للمصادر المرتبطة بروابط إنتاج.
-        For Each source As VelratoDocumentKey In VelratoDocumentLinkService.LinksOfTarget(
+        For Each source As SilaDocumentKey In VelratoDocumentLinkService.LinksOfTarget(
             connection, transaction, targetDocType, targetFatoraId, False).
-            Where(Function(item) item.Kind = VelratoDocumentLinkKind.Produce).
-            Select(Function(item) New VelratoDocumentKey(item.SourceDocType, item.SourceFatoraID)).
+            Where(Function(item) item.Kind = SilaDocumentLinkKind.Produce).
+            Select(Function(item) New SilaDocumentKey(item.SourceDocType, item.SourceFatoraID)).
             Distinct().OrderBy(Function(item) item.DocType).ThenBy(Function(item) item.FatoraID)
             VelratoOrderWorkOrderService.SyncState(connection, transaction, source.DocType, source.FatoraID, actor)
         Next
@@ -868,9 +868,9 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             If ToInt(Scalar(connection, transaction,
                "SELECT CASE WHEN EXISTS(SELECT 1 FROM dbo.TblFatora WHERE DocumentType=@d AND FatoraID=@f AND ISNULL(Del,0)<>1 AND ISNULL(DocumentWait,0)<>1) THEN 1 ELSE 0 END",
                "@d", targetDocType, "@f", targetFatoraId)) = 1 Then
-                For Each sourceGroup As VelratoDocumentKey In VelratoDocumentLinkService.LinksOfTarget(
+                For Each sourceGroup As SilaDocumentKey In VelratoDocumentLinkService.LinksOfTarget(
                     connection, transaction, targetDocType, targetFatoraId, False).
-                    Select(Function(item) New VelratoDocumentKey(item.SourceDocType, item.SourceFatoraID)).
+                    Select(Function(item) New SilaDocumentKey(item.SourceDocType, item.SourceFatoraID)).
                     Distinct().OrderBy(Function(item) item.DocType).ThenBy(Function(item) item.FatoraID)
                     ' Each source gets its own savepoint. A permit that is not created, or that
                     ' throws, rolls back only that source's attempt. The exception is swallowed so
@@ -889,8 +889,8 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         End If
     End Sub
 
-    Private Shared Function CopyLink(ByVal link As VelratoDocumentLink, ByVal qty As Decimal) As VelratoDocumentLink
-        Return New VelratoDocumentLink() With {
+    Private Shared Function CopyLink(ByVal link As SilaDocumentLink, ByVal qty As Decimal) As SilaDocumentLink
+        Return New SilaDocumentLink() With {
             .SourceDocType = link.SourceDocType,
             .SourceFatoraID = link.SourceFatoraID,
             .SourceLineID = link.SourceLineID,
@@ -902,21 +902,21 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         }
     End Function
 
-    Private Shared Function KindForSource(ByVal links As List(Of VelratoDocumentLink), ByVal itemId As Long,
-                                          ByVal itemOfLine As Dictionary(Of Long, Long)) As VelratoDocumentLinkKind
+    Private Shared Function KindForSource(ByVal links As List(Of SilaDocumentLink), ByVal itemId As Long,
+                                          ByVal itemOfLine As Dictionary(Of Long, Long)) As SilaDocumentLinkKind
         ' With one kind in use it wins. Otherwise the kind of a link whose source line has the
         ' same item wins. Otherwise the most frequent kind wins, and on a tie the one that appears
         ' first.
-        Dim sourceKinds As List(Of VelratoDocumentLinkKind) = links.Select(Function(item) item.Kind).Distinct().ToList()
+        Dim sourceKinds As List(Of SilaDocumentLinkKind) = links.Select(Function(item) item.Kind).Distinct().ToList()
         If sourceKinds.Count = 1 Then Return sourceKinds(0)
-        For Each link As VelratoDocumentLink In links
+        For Each link As SilaDocumentLink In links
             Dim sourceItemId As Long = 0
             If itemOfLine.TryGetValue(link.SourceLineID, sourceItemId) AndAlso sourceItemId = itemId Then Return link.Kind
         Next
         Return links.GroupBy(Function(item) item.Kind).OrderByDescending(Function(group) group.Count()).First().Key
     End Function
 
-    Private Shared Function TakenKey(ByVal lineId As Long, ByVal kind As VelratoDocumentLinkKind) As String
+    Private Shared Function TakenKey(ByVal lineId As Long, ByVal kind As SilaDocumentLinkKind) As String
         Return lineId.ToString(CultureInfo.InvariantCulture) & ":" & CInt(kind).ToString(CultureInfo.InvariantCulture)
     End Function
 
@@ -925,18 +925,18 @@ Public NotInheritable Class VelratoOrderDocumentFactory
     ''' بعد ما أخذته المستندات الأخرى والروابط المطلوبة؛ والسطر المصدر الأخير يأخذ الباقي.
     ''' </summary>
     Private Shared Sub AppendRelinkedLines(ByVal connection As SqlConnection, ByVal transaction As SqlTransaction,
-                                           ByVal existing As List(Of VelratoDocumentLink),
+                                           ByVal existing As List(Of SilaDocumentLink),
                                            ByVal unlinked As List(Of KeyValuePair(Of Long, TargetLine)),
                                            ByVal targetDocType As Long, ByVal targetFatoraId As Long,
-                                           ByVal wanted As List(Of VelratoDocumentLink), ByVal problems As List(Of String))
+                                           ByVal wanted As List(Of SilaDocumentLink), ByVal problems As List(Of String))
         VelratoOrderWorkflowSql.RequireTransaction(connection, transaction)
-        Dim sources As List(Of VelratoDocumentKey) = existing.Select(Function(item) New VelratoDocumentKey(item.SourceDocType, item.SourceFatoraID)).Distinct().ToList()
-        Dim linksBySource As New Dictionary(Of VelratoDocumentKey, List(Of VelratoDocumentLink))()
-        For Each link As VelratoDocumentLink In existing
-            Dim sourceKey As New VelratoDocumentKey(link.SourceDocType, link.SourceFatoraID)
-            Dim sourceLinks As List(Of VelratoDocumentLink) = Nothing
+        Dim sources As List(Of SilaDocumentKey) = existing.Select(Function(item) New SilaDocumentKey(item.SourceDocType, item.SourceFatoraID)).Distinct().ToList()
+        Dim linksBySource As New Dictionary(Of SilaDocumentKey, List(Of SilaDocumentLink))()
+        For Each link As SilaDocumentLink In existing
+            Dim sourceKey As New SilaDocumentKey(link.SourceDocType, link.SourceFatoraID)
+            Dim sourceLinks As List(Of SilaDocumentLink) = Nothing
             If Not linksBySource.TryGetValue(sourceKey, sourceLinks) Then
-                sourceLinks = New List(Of VelratoDocumentLink)()
+                sourceLinks = New List(Of SilaDocumentLink)()
                 linksBySource(sourceKey) = sourceLinks
             End If
             sourceLinks.Add(link)
@@ -968,15 +968,15 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         For Each donor As SourceOrderLine In donorLines
             ' Every donor's source is a key in linksBySource, because donors come only from those
             ' sources.
-            donor.Kind = KindForSource(linksBySource(New VelratoDocumentKey(donor.DocType, donor.FatoraID)), donor.ItemID, itemOfLine)
+            donor.Kind = KindForSource(linksBySource(New SilaDocumentKey(donor.DocType, donor.FatoraID)), donor.ItemID, itemOfLine)
         Next
 
         ' الكميات المأخوذة من سطور المصدر في المستندات الأخرى، لكل نوع رابط.
         Dim relinkArgs As New List(Of Object) From {"@thisType", targetDocType, "@thisId", targetFatoraId}
         Dim kindClauses As New List(Of String)()
         Dim paramIndex As Integer = 0
-        For Each sourceKey As VelratoDocumentKey In sources
-            For Each kind As VelratoDocumentLinkKind In linksBySource(sourceKey).Select(Function(item) item.Kind).Distinct()
+        For Each sourceKey As SilaDocumentKey In sources
+            For Each kind As SilaDocumentLinkKind In linksBySource(sourceKey).Select(Function(item) item.Kind).Distinct()
                 Dim dParam As String = "@sd" & paramIndex.ToString(CultureInfo.InvariantCulture)
                 Dim fParam As String = "@sf" & paramIndex.ToString(CultureInfo.InvariantCulture)
                 Dim kParam As String = "@sk" & paramIndex.ToString(CultureInfo.InvariantCulture)
@@ -992,10 +992,10 @@ Public NotInheritable Class VelratoOrderDocumentFactory
             "WHERE k.Del=0 AND NOT (k.TargetDocType=@thisType AND k.TargetFatoraID=@thisId) AND (" & String.Join(" OR ", kindClauses.ToArray()) & ") " &
             "GROUP BY k.SourceLineID,k.LinkKind",
             relinkArgs.ToArray()).Rows
-            takenByTargets(TakenKey(ToLong(takenRow("SourceLineID")), CType(CByte(ToInt(takenRow("LinkKind"))), VelratoDocumentLinkKind))) = ToDec(takenRow("Taken"))
+            takenByTargets(TakenKey(ToLong(takenRow("SourceLineID")), CType(CByte(ToInt(takenRow("LinkKind"))), SilaDocumentLinkKind))) = ToDec(takenRow("Taken"))
         Next
         Dim wantedByLine As New Dictionary(Of Long, Decimal)()
-        For Each item As VelratoDocumentLink In wanted
+        For Each item As SilaDocumentLink In wanted
             Dim current As Decimal = 0D
             wantedByLine.TryGetValue(item.SourceLineID, current)
             wantedByLine(item.SourceLineID) = current + item.Qty
@@ -1029,7 +1029,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
                     ' donors with 3 and 5 available and a line of 10 give 3, then 7.
                     Dim part As Decimal = If(donorIndex = donors.Count - 1, rest, If(available > 0D, Math.Min(rest, available), 0D))
                     If part > 0D Then
-                        wanted.Add(New VelratoDocumentLink() With {
+                        wanted.Add(New SilaDocumentLink() With {
                             .SourceDocType = donor.DocType,
                             .SourceFatoraID = donor.FatoraID,
                             .SourceLineID = donor.LineID,
@@ -1056,7 +1056,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         Public LineID As Long
         Public ItemID As Long
         Public BaseQty As Decimal
-        Public Kind As VelratoDocumentLinkKind
+        Public Kind As SilaDocumentLinkKind
     End Class
 
     Private NotInheritable Class TargetLine

@@ -191,7 +191,7 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
         Public ItemID As Long
         Public ItemName As String = String.Empty
         Public Qty As Decimal
-        Public Kind As VelratoDocumentLinkKind
+        Public Kind As SilaDocumentLinkKind
         Public TypeCaption As String = String.Empty
     End Class
 
@@ -284,13 +284,13 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
             Dim salesReturn = itemGroup.Where(Function(row) VelratoOrderWorkflowSql.ToInt(row("BookType")) = 3).ToList()
             ' Each call has its own allocated array. Receipts, delivery notes and invoices each
             ' fill the order lines from the first line, without using up each other's room.
-            FillForward(lines, estelamVoucher, VelratoDocumentLinkKind.Produce, "استلام إنتاج", plan.Links, Nothing)
-            FillForward(lines, deliveryVoucher, VelratoDocumentLinkKind.Produce, "استلام تحت التشغيل", plan.Links, Nothing)
-            FillForward(lines, deliveryNote, VelratoDocumentLinkKind.Fulfil, "إذن تسليم", plan.Links, Nothing)
+            FillForward(lines, estelamVoucher, SilaDocumentLinkKind.Produce, "استلام إنتاج", plan.Links, Nothing)
+            FillForward(lines, deliveryVoucher, SilaDocumentLinkKind.Produce, "استلام تحت التشغيل", plan.Links, Nothing)
+            FillForward(lines, deliveryNote, SilaDocumentLinkKind.Fulfil, "إذن تسليم", plan.Links, Nothing)
             ' Stays all zeros when there are no invoices, because FillForward returns before
             ' copying. Returns for that item then get no link.
             Dim billed(lines.Count - 1) As Decimal
-            FillForward(lines, salesInvoice, VelratoDocumentLinkKind.Bill, "فاتورة مبيعات", plan.Links, billed)
+            FillForward(lines, salesInvoice, SilaDocumentLinkKind.Bill, "فاتورة مبيعات", plan.Links, billed)
             FillReturnsBackward(lines, salesReturn, billed, plan.Links)
         Next
 
@@ -299,7 +299,7 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
     End Function
 
     ''' <summary>استيعاب أمامي بالترتيب الزمني: يملأ السطر الحالي، والمستند الواحد قد يتوزع لعدة أسطر.</summary>
-    Private Shared Sub FillForward(lines As List(Of OrderLine), targets As List(Of DataRow), kind As VelratoDocumentLinkKind,
+    Private Shared Sub FillForward(lines As List(Of OrderLine), targets As List(Of DataRow), kind As SilaDocumentLinkKind,
         caption As String, output As List(Of PlannedLink), allocatedOut As Decimal())
         If targets.Count = 0 Then Return
         Dim allocated(lines.Count - 1) As Decimal
@@ -350,7 +350,7 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
                 Dim room = billed(index) - allocated(index)
                 If room <= 0D Then Continue For
                 Dim put As Decimal = Math.Min(left, room)
-                output.Add(NewLink(target, lines(index).LineID, put, VelratoDocumentLinkKind.Bill, "مردود مبيعات"))
+                output.Add(NewLink(target, lines(index).LineID, put, SilaDocumentLinkKind.Bill, "مردود مبيعات"))
                 allocated(index) += put
                 left -= put
             Next
@@ -393,7 +393,7 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
         Next
     End Sub
 
-    Private Shared Function NewLink(target As DataRow, sourceLineId As Long, qty As Decimal, kind As VelratoDocumentLinkKind,
+    Private Shared Function NewLink(target As DataRow, sourceLineId As Long, qty As Decimal, kind As SilaDocumentLinkKind,
         caption As String) As PlannedLink
         Return New PlannedLink() With {
             .OrderSheetID = VelratoOrderWorkflowSql.ToLong(target("OrderSheetID")),
@@ -410,10 +410,10 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
             .Qty = Decimal.Round(qty, 3), .Kind = kind, .TypeCaption = caption}
     End Function
 
-    Private Shared Function OrdersOf(plan As LegacyPlan) As List(Of VelratoDocumentKey)
+    Private Shared Function OrdersOf(plan As LegacyPlan) As List(Of SilaDocumentKey)
         ' Sorting by DocType then FatoraID makes every Apply lock the orders in the same order.
-        Return plan.Links.Select(Function(link) New VelratoDocumentKey(link.OrderSheetID, link.OrderFatoraID)).
-            Concat(plan.WorkOrders.Select(Function(order) New VelratoDocumentKey(order.OrderSheetID, order.OrderFatoraID))).
+        Return plan.Links.Select(Function(link) New SilaDocumentKey(link.OrderSheetID, link.OrderFatoraID)).
+            Concat(plan.WorkOrders.Select(Function(order) New SilaDocumentKey(order.OrderSheetID, order.OrderFatoraID))).
             Distinct().OrderBy(Function(key) key.DocType).ThenBy(Function(key) key.FatoraID).ToList()
     End Function
 
@@ -431,10 +431,10 @@ Public NotInheritable Class VelratoOrderLegacyLinkService
         Return fatoraId.ToString(CultureInfo.InvariantCulture)
     End Function
 
-    Private Shared Function KindCaption(kind As VelratoDocumentLinkKind) As String
+    Private Shared Function KindCaption(kind As SilaDocumentLinkKind) As String
         Select Case kind
-            Case VelratoDocumentLinkKind.Fulfil : Return "ربط تسليم"
-            Case VelratoDocumentLinkKind.Produce : Return "ربط إنتاج"
+            Case SilaDocumentLinkKind.Fulfil : Return "ربط تسليم"
+            Case SilaDocumentLinkKind.Produce : Return "ربط إنتاج"
             ' Every kind other than Fulfil and Produce, Bill included, gets the billing caption.
             Case Else : Return "ربط فوترة"
         End Select

@@ -77,7 +77,7 @@ Public NotInheritable Class VelratoOrderPrintCategoryViewMigrationService
         ' The need is checked only after the lock is held. A concurrent caller that waited will
         ' then see the marker and the matching view, and return Skipped instead of migrating
         ' twice.
-        If Not IsMigrationRequired(connection, transaction) Then Return New VelratoItemMasterMigrationResult With {.Status = VelratoItemMasterMigrationStatus.Skipped}
+        If Not IsMigrationRequired(connection, transaction) Then Return New VelratoItemMasterMigrationResult With {.Status = SilaItemMasterMigrationStatus.Skipped}
         Dim failure As String = ReadinessFailure(connection, transaction)
         If failure <> "" Then Throw New InvalidOperationException(failure)
         ReplaceView(connection, transaction, PrintGroupViewName, PrintGroupViewBody)
@@ -99,7 +99,7 @@ Public NotInheritable Class VelratoOrderPrintCategoryViewMigrationService
         If ReferencesClassificationTable(connection, transaction, PrintGroupViewName) Then Throw New InvalidOperationException("ITEM_SCHEMA_VIEW_CONTRACT_INVALID: ViewItemEffectivePrintGroup")
         If Not PrintGroupDefinitionMatches(connection, transaction) Then Throw New InvalidOperationException("ITEM_SCHEMA_VIEW_CONTRACT_INVALID: ViewItemEffectivePrintGroup")
         If Not HasMarker(connection, transaction, MigrationKey) Then Throw New InvalidOperationException("ITEM_MASTER_ORDER_PRINT_CATEGORY_MARKER_MISSING")
-        Return New VelratoItemMasterMigrationResult With {.Status = VelratoItemMasterMigrationStatus.Migrated}
+        Return New VelratoItemMasterMigrationResult With {.Status = SilaItemMasterMigrationStatus.Migrated}
     End Function
 
     Private Shared Sub ReplaceView(connection As SqlConnection, transaction As SqlTransaction, name As String, body As String)

@@ -59,8 +59,8 @@ Public NotInheritable Class VelratoOrderProductionTrackingService
         End Try
     End Function
 
-    Public Shared Function Load(connectionString As String, filter As VelratoOrderProductionTrackingFilter, Optional showValues As Boolean = False) As DataTable
-        If filter Is Nothing Then filter = New VelratoOrderProductionTrackingFilter()
+    Public Shared Function Load(connectionString As String, filter As SilaOrderProductionTrackingFilter, Optional showValues As Boolean = False) As DataTable
+        If filter Is Nothing Then filter = New SilaOrderProductionTrackingFilter()
         ' With no connection the caller still gets the full non-Gallalor column set.
         If String.IsNullOrWhiteSpace(connectionString) Then Return EmptyTable(False, showValues)
 
@@ -104,7 +104,7 @@ Public NotInheritable Class VelratoOrderProductionTrackingService
         Return schema
     End Function
 
-    Private Shared Function BuildSql(schema As SchemaProbe, filter As VelratoOrderProductionTrackingFilter, showValues As Boolean, parameters As List(Of SqlParameter)) As String
+    Private Shared Function BuildSql(schema As SchemaProbe, filter As SilaOrderProductionTrackingFilter, showValues As Boolean, parameters As List(Of SqlParameter)) As String
         Dim conditions As New List(Of String)() From {"ISNULL(f.Del,0)<>1"}
         If filter.FromDate.HasValue Then conditions.Add("f.DocumentDate>=@from")
         If filter.ToDate.HasValue Then conditions.Add("f.DocumentDate<@to")

@@ -79,24 +79,24 @@ Public NotInheritable Class VelratoOrderWorkflowChain
 
     Public Shared Function IsValidPair(sourceBookType As Integer,
                                        targetBookType As Integer,
-                                       kind As VelratoDocumentLinkKind) As Boolean
+                                       kind As SilaDocumentLinkKind) As Boolean
         Select Case kind
-            Case VelratoDocumentLinkKind.Fulfil
+            Case SilaDocumentLinkKind.Fulfil
                 ' A return is valid under both Fulfil and Bill. For example, 18→16 and 18→4 pass
                 ' Fulfil, but 18→2 does not.
                 Return IsOrderType(sourceBookType) AndAlso
                     (targetBookType = FulfilTargetType(sourceBookType) OrElse
                      targetBookType = ReturnTargetType(sourceBookType))
-            Case VelratoDocumentLinkKind.Bill
+            Case SilaDocumentLinkKind.Bill
                 Return IsOrderType(sourceBookType) AndAlso
                     (targetBookType = BillTargetType(sourceBookType) OrElse
                      targetBookType = ReturnTargetType(sourceBookType))
-            Case VelratoDocumentLinkKind.OrderFromRequest
+            Case SilaDocumentLinkKind.OrderFromRequest
                 ' Purchase requests and RFQs lead only to purchase orders, and sales quotes lead
                 ' only to sales orders.
                 Return IsPredecessorType(sourceBookType) AndAlso
                     targetBookType = OrderTypeFor(sourceBookType)
-            Case VelratoDocumentLinkKind.Produce
+            Case SilaDocumentLinkKind.Produce
                 ' Production links run only from a sales order to a receipt book.
                 Return sourceBookType = SalesOrderType AndAlso targetBookType = ReceiptType
         End Select

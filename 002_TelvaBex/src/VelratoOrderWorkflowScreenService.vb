@@ -45,18 +45,18 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
     ''' يقرأ شريط حالة مستند: موقعه (أمر / تسليم / استلام) مع حالة ترحيل
     ''' الأمر (جزئي/مكتمل/لم يبدأ)، وحالة الأمر، والمتبقي، ومستندات الشجرة المرتبطة.
     ''' </summary>
-    Public Shared Function LoadStrip(connectionString As String, sheetId As Long, fatoraId As Long) As VelratoOrderStripSnapshot
+    Public Shared Function LoadStrip(connectionString As String, sheetId As Long, fatoraId As Long) As SilaOrderStripSnapshot
         ' Every early return gives the inactive snapshot. No connection is opened when sheetId
         ' is not positive or the connection string is blank.
-        Dim result As VelratoOrderStripSnapshot = VelratoOrderStripSnapshot.Inactive()
+        Dim result As SilaOrderStripSnapshot = SilaOrderStripSnapshot.Inactive()
         If sheetId <= 0 OrElse String.IsNullOrWhiteSpace(connectionString) Then Return result
 
-        Dim settings As VelratoOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Current(connectionString)
+        Dim settings As SilaOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Current(connectionString)
         If Not settings.Enabled Then Return result
 
         Using cn As New SqlConnection(connectionString)
             cn.Open()
-            Dim book As VelratoOrderWorkflowBook = VelratoOrderWorkflowSettings.ReadBook(cn, Nothing, sheetId)
+            Dim book As SilaOrderWorkflowBook = VelratoOrderWorkflowSettings.ReadBook(cn, Nothing, sheetId)
             If Not book.Exists OrElse Not book.InWorkflow Then Return result
 
             result.Active = True
@@ -130,11 +130,11 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                     result.NeedsPricing = result.WorkOrdersActive AndAlso
                         settings.ProductionValuation = 2 AndAlso
                         VelratoOrderPricingService.NeedsPricing(summary.Lines)
-                    For Each doc As VelratoLinkedDocument In LinkedTargets(cn, sheetId, fatoraId)
+                    For Each doc As SilaLinkedDocument In LinkedTargets(cn, sheetId, fatoraId)
                         Select Case doc.Kind
-                            Case VelratoDocumentLinkKind.Fulfil : result.FulfilDocuments.Add(doc)
-                            Case VelratoDocumentLinkKind.Bill : result.BillDocuments.Add(doc)
-                            Case VelratoDocumentLinkKind.Produce : result.ProduceDocuments.Add(doc)
+                            Case SilaDocumentLinkKind.Fulfil : result.FulfilDocuments.Add(doc)
+                            Case SilaDocumentLinkKind.Bill : result.BillDocuments.Add(doc)
+                            Case SilaDocumentLinkKind.Produce : result.ProduceDocuments.Add(doc)
                             Case Else : result.OrderDocuments.Add(doc)
                         End Select
                     Next
@@ -155,7 +155,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                         ' recalculated OrderState replaces the one read from the header.
                         Using tx As SqlTransaction = cn.BeginTransaction(IsolationLevel.ReadCommitted)
                             VelratoOrderWorkflowSql.LockDocument(cn, tx, sheetId, fatoraId)
-                            Dim st As VelratoOrderStateResult =
+                            Dim st As SilaOrderStateResult =
                                 VelratoOrderStateService.Recalculate(cn, tx, sheetId, fatoraId)
                             tx.Commit()
                             result.OrderState = st.OrderState
@@ -180,7 +180,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
     End Function
 
     ''' <summary>مستندات تالية للمستند (أمر←تسليم، أمر←استلام، تسليم←استلام).</summary>
-    Public Shared Function LinkedTargets(connection As SqlConnection, sheetId As Long, fatoraId As Long) As List(Of VelratoLinkedDocument)
+    Public Shared Function LinkedTargets(connection As SqlConnection, sheetId As Long, fatoraId As Long) As List(Of SilaLinkedDocument)
         ' The document placeholders are replaced by the target columns. The inner join to
         ' TblFatora drops links whose target document is deleted.
         Return ReadDocuments(connection,
@@ -194,7 +194,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
     End Function
 
     ''' <summary>مستندات سابقة للمستند.</summary>
-    Public Shared Function LinkedSources(connection As SqlConnection, sheetId As Long, fatoraId As Long) As List(Of VelratoLinkedDocument)
+    Public Shared Function LinkedSources(connection As SqlConnection, sheetId As Long, fatoraId As Long) As List(Of SilaLinkedDocument)
         Return ReadDocuments(connection,
             "SELECT DISTINCT k.SourceDocType AS SheetID,k.SourceFatoraID AS FatoraID,k.LinkKind," &
             "ISNULL(s.SheetName,N'') AS SheetName,CONVERT(int,ISNULL(s.DocumentType,0)) AS BookType," &
@@ -205,19 +205,19 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
             "ORDER BY k.SourceDocType,k.SourceFatoraID", sheetId, fatoraId)
     End Function
 
-    Private Shared Function ReadDocuments(connection As SqlConnection, sql As String, sheetId As Long, fatoraId As Long) As List(Of VelratoLinkedDocument)
-        Dim result As New List(Of VelratoLinkedDocument)
+    Private Shared Function ReadDocuments(connection As SqlConnection, sql As String, sheetId As Long, fatoraId As Long) As List(Of SilaLinkedDocument)
+        Dim result As New List(Of SilaLinkedDocument)
         ' When the link schema is not ready, an empty list is returned instead of a query
         ' error.
         If Not VelratoDocumentLinkService.SchemaReady(connection, Nothing) Then Return result
         Dim table As DataTable = VelratoOrderWorkflowSql.Query(connection, Nothing, sql,
             "@d", sheetId, "@f", fatoraId)
         For Each row As DataRow In table.Rows
-            Dim doc As New VelratoLinkedDocument With {
+            Dim doc As New SilaLinkedDocument With {
                 .SheetID = VelratoOrderWorkflowSql.ToLong(row("SheetID")),
                 .FatoraID = VelratoOrderWorkflowSql.ToLong(row("FatoraID")),
                 .BookType = VelratoOrderWorkflowSql.ToInt(row("BookType")),
-                .Kind = CType(VelratoOrderWorkflowSql.ToInt(row("LinkKind")), VelratoDocumentLinkKind),
+                .Kind = CType(VelratoOrderWorkflowSql.ToInt(row("LinkKind")), SilaDocumentLinkKind),
                 .SheetName = Convert.ToString(row("SheetName"), CultureInfo.InvariantCulture).Trim(),
                 .DocumentNo = Convert.ToString(row("DocumentNo"), CultureInfo.InvariantCulture).Trim(),
                 .Pending = VelratoOrderWorkflowSql.ToInt(row("DocumentWait")) = 1}
@@ -239,11 +239,11 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
     ''' التأكيد أثناء رفع موافقة قائمة.
     ''' </summary>
     Public Shared Function RunOrderCommand(connectionString As String, sheetId As Long, fatoraId As Long, command As String, actor As Long,
-        Optional canExecute As Func(Of String, Boolean) = Nothing) As VelratoOrderStateResult
+        Optional canExecute As Func(Of String, Boolean) = Nothing) As SilaOrderStateResult
         Using cn As New SqlConnection(connectionString)
             cn.Open()
             Using tx As SqlTransaction = cn.BeginTransaction(IsolationLevel.ReadCommitted)
-                Dim result As VelratoOrderStateResult
+                Dim result As SilaOrderStateResult
                 Select Case command
                     Case "confirm"
                         result = VelratoOrderStateService.Confirm(cn, tx, sheetId, fatoraId, actor, canExecute)
@@ -344,7 +344,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
     End Function
 
     ''' <summary>يحمّل لوحة التتبع الديناميكية (صف لكل مستند أمر).</summary>
-    Public Shared Function LoadTracking(connectionString As String, filter As VelratoOrderTrackingFilter,
+    Public Shared Function LoadTracking(connectionString As String, filter As SilaOrderTrackingFilter,
                                         Optional includeValues As Boolean = True) As DataTable
         Dim result As DataTable = LoadTrackingCore(connectionString, filter)
         ' Values are still computed by the query and then blanked here. AllowDBNull is opened
@@ -366,11 +366,11 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
         Return result
     End Function
 
-    Private Shared Function LoadTrackingCore(connectionString As String, filter As VelratoOrderTrackingFilter) As DataTable
-        If filter Is Nothing Then filter = New VelratoOrderTrackingFilter
+    Private Shared Function LoadTrackingCore(connectionString As String, filter As SilaOrderTrackingFilter) As DataTable
+        If filter Is Nothing Then filter = New SilaOrderTrackingFilter
         Using cn As New SqlConnection(connectionString)
             cn.Open()
-            Dim settings As VelratoOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Read(cn, Nothing)
+            Dim settings As SilaOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Read(cn, Nothing)
             Dim empty As DataTable = EmptyTracking()
             ' The empty table carries the same columns as a loaded result, captions included,
             ' so grids bind the same way either way.
@@ -480,8 +480,8 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
     ''' المطلوبة والمُنجَزة والمُفوترة والمُنتَجة وتحت التشغيل، مع قيمها.
     ''' </summary>
     ''' <param name="filter">فلتر الواجهة المشترك مع متابعة الأوامر.</param>
-    Public Shared Function LoadTrackingLines(connectionString As String, filter As VelratoOrderTrackingFilter, includeValues As Boolean) As DataTable
-        If filter Is Nothing Then filter = New VelratoOrderTrackingFilter
+    Public Shared Function LoadTrackingLines(connectionString As String, filter As SilaOrderTrackingFilter, includeValues As Boolean) As DataTable
+        If filter Is Nothing Then filter = New SilaOrderTrackingFilter
         Dim gallalor As Boolean = VelratoOrderProductionTrackingService.GallalorCustomizationOn()
         ' The customization flag is read before any connection, so a blank connection string
         ' still returns an empty table whose columns match that flag.
@@ -529,7 +529,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
         Return probe
     End Function
 
-    Private Shared Function TrackingScopeSql(types As String, filter As VelratoOrderTrackingFilter, hasBranch As Boolean, hasEstelamType As Boolean) As String
+    Private Shared Function TrackingScopeSql(types As String, filter As SilaOrderTrackingFilter, hasBranch As Boolean, hasEstelamType As Boolean) As String
         Dim conditions As New List(Of String) From {"ISNULL(f.Del,0)<>1"}
         If filter.FromDate.HasValue Then conditions.Add("f.DocumentDate>=@from")
         If filter.ToDate.HasValue Then conditions.Add("f.DocumentDate<@to")
@@ -614,7 +614,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
     End Function
 
     ''' <summary>يبني استعلام بنود التتبع.</summary>
-    Private Shared Function BuildTrackingLinesSql(types As String, filter As VelratoOrderTrackingFilter,
+    Private Shared Function BuildTrackingLinesSql(types As String, filter As SilaOrderTrackingFilter,
                                                   probe As TrackingProbe, includeValues As Boolean,
                                                   gallalorColumns As HashSet(Of String)) As String
         Dim fulfilled As String = FlooredQtySql("ISNULL(p.Ful,0)")

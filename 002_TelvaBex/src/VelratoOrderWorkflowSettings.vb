@@ -9,7 +9,7 @@ Public NotInheritable Class VelratoOrderWorkflowSettings
 
     Private Const CacheSeconds As Integer = 30
     Private Shared ReadOnly Gate As New Object()
-    Private Shared ReadOnly Cache As New Dictionary(Of String, KeyValuePair(Of DateTime, VelratoOrderWorkflowSettingsSnapshot))(StringComparer.Ordinal)
+    Private Shared ReadOnly Cache As New Dictionary(Of String, KeyValuePair(Of DateTime, SilaOrderWorkflowSettingsSnapshot))(StringComparer.Ordinal)
 
     ''' <summary>
     ''' Four result sets, read in order by Read: the main switch with its limits, AutoPermit, the
@@ -86,11 +86,11 @@ Public NotInheritable Class VelratoOrderWorkflowSettings
     ''' Any field whose result set is missing keeps its Off() value.
     ''' </summary>
     Public Shared Function Read(connection As SqlClient.SqlConnection,
-                                transaction As SqlClient.SqlTransaction) As VelratoOrderWorkflowSettingsSnapshot
+                                transaction As SqlClient.SqlTransaction) As SilaOrderWorkflowSettingsSnapshot
         VelratoOrderWorkflowSql.RequireOpen(connection, transaction)
         ' Fields are filled one by one on this instance; the catch below returns a new Off()
         ' instead, so partly read values are dropped.
-        Dim offState = VelratoOrderWorkflowSettingsSnapshot.Off()
+        Dim offState = SilaOrderWorkflowSettingsSnapshot.Off()
         Try
             Using command = VelratoOrderWorkflowSql.NewCommand(connection, transaction, SettingsSql)
                 Using reader = command.ExecuteReader()
@@ -123,7 +123,7 @@ Public NotInheritable Class VelratoOrderWorkflowSettings
             Return offState
         Catch ex As SqlClient.SqlException
             ' Only SqlException is swallowed; any other exception reaches the caller.
-            Return VelratoOrderWorkflowSettingsSnapshot.Off()
+            Return SilaOrderWorkflowSettingsSnapshot.Off()
         End Try
     End Function
 
@@ -132,13 +132,13 @@ Public NotInheritable Class VelratoOrderWorkflowSettings
     ''' comparison, so strings that differ only in spacing inside get separate entries. For example,
     ''' a load at 10:00:00 is served until 10:00:30.
     ''' </summary>
-    Public Shared Function Current(Optional connectionString As String = Nothing) As VelratoOrderWorkflowSettingsSnapshot
+    Public Shared Function Current(Optional connectionString As String = Nothing) As SilaOrderWorkflowSettingsSnapshot
         Dim target = If(String.IsNullOrWhiteSpace(connectionString),
                         SafeCurrentConnectionString(), connectionString.Trim())
         ' With no usable connection string the result is Off() and nothing is cached.
-        If target = String.Empty Then Return VelratoOrderWorkflowSettingsSnapshot.Off()
+        If target = String.Empty Then Return SilaOrderWorkflowSettingsSnapshot.Off()
         SyncLock Gate
-            Dim existing As KeyValuePair(Of DateTime, VelratoOrderWorkflowSettingsSnapshot)
+            Dim existing As KeyValuePair(Of DateTime, SilaOrderWorkflowSettingsSnapshot)
             existing = Nothing
             ' The lock is released before the database read, so two callers can both load. The
             ' later write wins.
@@ -147,7 +147,7 @@ Public NotInheritable Class VelratoOrderWorkflowSettings
                 Return existing.Value
             End If
         End SyncLock
-        Dim loaded As VelratoOrderWorkflowSettingsSnapshot
+        Dim loaded As SilaOrderWorkflowSettingsSnapshot
         Try
             Using connection As New SqlClient.SqlConnection(target)
                 connection.Open()
@@ -155,10 +155,10 @@ Public NotInheritable Class VelratoOrderWorkflowSettings
             End Using
         Catch
             ' Any failure, not only SqlException, is cached as Off() for the full 30 seconds.
-            loaded = VelratoOrderWorkflowSettingsSnapshot.Off()
+            loaded = SilaOrderWorkflowSettingsSnapshot.Off()
         End Try
         SyncLock Gate
-            Cache(target) = New KeyValuePair(Of DateTime, VelratoOrderWorkflowSettingsSnapshot)(DateTime.UtcNow, loaded)
+            Cache(target) = New KeyValuePair(Of DateTime, SilaOrderWorkflowSettingsSnapshot)(DateTime.UtcNow, loaded)
         End SyncLock
         Return loaded
     End Function
@@ -275,9 +275,9 @@ Public NotInheritable Class VelratoOrderWorkflowSettings
 
     Public Shared Function ReadBook(connection As SqlClient.SqlConnection,
                                     transaction As SqlClient.SqlTransaction,
-                                    sheetId As Long) As VelratoOrderWorkflowBook
+                                    sheetId As Long) As SilaOrderWorkflowBook
         VelratoOrderWorkflowSql.RequireOpen(connection, transaction)
-        Dim book As New VelratoOrderWorkflowBook() With {.SheetID = sheetId}
+        Dim book As New SilaOrderWorkflowBook() With {.SheetID = sheetId}
         ' A non-positive id returns Exists=False without touching the database.
         If sheetId <= 0L Then Return book
         Using command = VelratoOrderWorkflowSql.NewCommand(connection, transaction, BookSql)
@@ -342,7 +342,7 @@ Public NotInheritable Class VelratoOrderWorkflowSettings
         Return WorkOrdersActive(Read(connection, transaction))
     End Function
 
-    Friend Shared Function WorkOrdersActive(snapshot As VelratoOrderWorkflowSettingsSnapshot) As Boolean
+    Friend Shared Function WorkOrdersActive(snapshot As SilaOrderWorkflowSettingsSnapshot) As Boolean
         ' Work orders need the main switch, the work-order switch and a SystemType of 2 or 3.
         Return snapshot IsNot Nothing AndAlso snapshot.Enabled AndAlso snapshot.UseWorkOrder AndAlso
             (snapshot.SystemType = 2L OrElse snapshot.SystemType = 3L)

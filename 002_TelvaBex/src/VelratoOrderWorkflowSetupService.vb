@@ -145,7 +145,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
     ''' Only reads; nothing is written while proposing.
     ''' </summary>
     Public Shared Function Propose(connection As SqlConnection, transaction As SqlTransaction) As SetupPlan
-        Dim settings As VelratoOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Read(connection, transaction)
+        Dim settings As SilaOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Read(connection, transaction)
         If Not settings.SchemaReady Then Throw New InvalidOperationException("يلزم تحديث قاعدة الشركة قبل تهيئة دورة الأوامر: أعد فتح البرنامج ليطبّق التحديث.")
         ' The 1% default applies only when the workflow is off and no positive tolerance is
         ' stored. Once the workflow is enabled, a stored 0 is kept.
@@ -239,7 +239,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
     End Sub
 
     Private Shared Function AddProductionReceiptBook(connection As SqlConnection, transaction As SqlTransaction, plan As SetupPlan) As Long
-        Dim settings As VelratoOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Read(connection, transaction)
+        Dim settings As SilaOrderWorkflowSettingsSnapshot = VelratoOrderWorkflowSettings.Read(connection, transaction)
         ' A production receipt book is proposed only for system types 2 and 3.
         If settings.SystemType <> 2L AndAlso settings.SystemType <> 3L Then Return 0L
         ' It starts unticked, so it is touched only when chosen explicitly.
@@ -460,7 +460,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
             Return
         End If
         ' Any read failure yields Nothing, which is treated the same as a missing stamp.
-        Dim current As VelratoPermissionV2Repository.VelratoRoleProfileLoadResult = TryReadRoleProfile(connection, transaction, group.GroupNo)
+        Dim current As SilaPermissionV2Repository.VelratoRoleProfileLoadResult = TryReadRoleProfile(connection, transaction, group.GroupNo)
         If current Is Nothing OrElse current.NativeStamp Is Nothing Then
             ' Without a native profile stamp the role profile cannot be saved here.
             result.PermitApprovalPending.Add(group.GroupName) : Return
@@ -498,7 +498,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
                 For Each column In compatibilityColumns : compatibilitySnapshot(column) = snapshot(column) : Next
             End If
         End If
-        VelratoPermissionV2Repository.SaveRoleManaged(connection, transaction, group.GroupNo, grants, resources, scopes, inventoryGrants, actor, inventoryGrants, versions, current.NativeStamp)
+        SilaPermissionV2Repository.SaveRoleManaged(connection, transaction, group.GroupNo, grants, resources, scopes, inventoryGrants, actor, inventoryGrants, versions, current.NativeStamp)
         ' When the group has no TblSecurity row the snapshot is empty, and no restore runs.
         If compatibilitySnapshot.Count > 0 Then
             Dim assignments As New List(Of String)()
@@ -513,15 +513,15 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
             parameters.Add("@g") : parameters.Add(group.GroupNo)
             Exec(connection, transaction, "UPDATE dbo.TblSecurity SET " & String.Join(", ", assignments) & " WHERE GroupNo=@g", parameters.ToArray())
         End If
-        Dim modern As VelratoPermissionV2Repository.VelratoRoleProfileLoadResult = TryReadRoleProfile(connection, transaction, group.GroupNo)
+        Dim modern As SilaPermissionV2Repository.VelratoRoleProfileLoadResult = TryReadRoleProfile(connection, transaction, group.GroupNo)
         ' Approval is reported as granted only if both approve keys are present when the profile
         ' is read again after saving.
         If modern IsNot Nothing AndAlso modern.EditorAllowedKeys.Contains("inventory.receipt.approve") AndAlso modern.EditorAllowedKeys.Contains("inventory.issue.approve") Then result.PermitApprovalGranted.Add(group.GroupName) Else result.PermitApprovalPending.Add(group.GroupName)
     End Sub
 
-    Private Shared Function TryReadRoleProfile(connection As SqlConnection, transaction As SqlTransaction, groupNo As Long) As VelratoPermissionV2Repository.VelratoRoleProfileLoadResult
+    Private Shared Function TryReadRoleProfile(connection As SqlConnection, transaction As SqlTransaction, groupNo As Long) As SilaPermissionV2Repository.VelratoRoleProfileLoadResult
         Try
-            Return VelratoPermissionV2Repository.ReadRoleProfileNative(connection, transaction, groupNo)
+            Return SilaPermissionV2Repository.ReadRoleProfileNative(connection, transaction, groupNo)
         Catch ex As Exception
             Return Nothing
         End Try

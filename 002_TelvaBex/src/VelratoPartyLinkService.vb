@@ -180,7 +180,7 @@ Public NotInheritable Class VelratoPartyLinkService
         Return SubLedgerHiddenCardItems(True, VelratoSubLedgerControlService.LoadControls(OBJ.SQLconn.ConnectionString))
     End Function
 
-    Public Shared Function SubLedgerHiddenCardItems(enabled As Boolean, controls As IEnumerable(Of VelratoSubLedgerControl)) As HashSet(Of String)
+    Public Shared Function SubLedgerHiddenCardItems(enabled As Boolean, controls As IEnumerable(Of SilaSubLedgerControl)) As HashSet(Of String)
         Dim result As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         If Not enabled OrElse controls Is Nothing Then Return result
         ' Only these six permission items are hidden. Control types mapping to any other item are
@@ -248,7 +248,7 @@ Public NotInheritable Class VelratoPartyLinkService
     End Function
 
     ''' <summary>روابط الجهة بترتيب زمني. بدون includeHistorical تُرجَع الجارية فقط.</summary>
-    Public Shared Function GetLinks(cs As String, partyID As Long, includeHistorical As Boolean) As List(Of VelratoPartyLinkInfo)
+    Public Shared Function GetLinks(cs As String, partyID As Long, includeHistorical As Boolean) As List(Of SilaPartyLinkInfo)
         Using conn As New SqlConnection(cs)
             conn.Open()
             Return GetLinksWithin(conn, Nothing, partyID, includeHistorical)
@@ -259,8 +259,8 @@ Public NotInheritable Class VelratoPartyLinkService
     ''' tx may be Nothing, in which case the reader runs outside any transaction. A non-positive
     ''' party returns an empty list without querying.
     ''' </summary>
-    Public Shared Function GetLinksWithin(connection As SqlConnection, tx As SqlTransaction, partyID As Long, includeHistorical As Boolean) As List(Of VelratoPartyLinkInfo)
-        Dim result As New List(Of VelratoPartyLinkInfo)
+    Public Shared Function GetLinksWithin(connection As SqlConnection, tx As SqlTransaction, partyID As Long, includeHistorical As Boolean) As List(Of SilaPartyLinkInfo)
+        Dim result As New List(Of SilaPartyLinkInfo)
         If partyID <= 0 Then Return result
         Using cmd As New SqlCommand(
                 "SELECT l.LinkID, l.PartyID, l.TreeID, l.ControlTreeID, l.PartyType, " &
@@ -272,7 +272,7 @@ Public NotInheritable Class VelratoPartyLinkService
             cmd.Parameters.Add("@party", SqlDbType.BigInt).Value = partyID
             Using reader = cmd.ExecuteReader()
                 While reader.Read()
-                    result.Add(New VelratoPartyLinkInfo With {
+                    result.Add(New SilaPartyLinkInfo With {
                         .LinkID = Convert.ToInt64(reader("LinkID"), CultureInfo.InvariantCulture),
                         .PartyID = Convert.ToInt64(reader("PartyID"), CultureInfo.InvariantCulture),
                         .TreeID = Convert.ToInt64(reader("TreeID"), CultureInfo.InvariantCulture),
@@ -323,14 +323,14 @@ Public NotInheritable Class VelratoPartyLinkService
     ''' <summary>
     ''' الحسابات الإجمالية المتاحة للاختيار، بعد حل النطاق عبر VelratoSubLedgerPickPolicy.
     ''' </summary>
-    Public Shared Function EligibleControls(cs As String, role As VelratoSubLedgerPickRole, typeHint As String, callerConditional As String) As List(Of VelratoSubLedgerControl)
-        If Not SchemaReady(cs) Then Return New List(Of VelratoSubLedgerControl)
+    Public Shared Function EligibleControls(cs As String, role As VelratoSubLedgerPickRole, typeHint As String, callerConditional As String) As List(Of SilaSubLedgerControl)
+        If Not SchemaReady(cs) Then Return New List(Of SilaSubLedgerControl)
         Return EligibleControls(VelratoSubLedgerPickPolicy.ResolveFor(cs, role, typeHint, callerConditional), role, typeHint)
     End Function
 
     ''' <summary>الحسابات الإجمالية ضمن النطاق، مع استبعاد الضمنية وتصفية النوع عند دور الجهة.</summary>
-    Public Shared Function EligibleControls(scope As VelratoSubLedgerPickScope, role As VelratoSubLedgerPickRole, typeHint As String) As List(Of VelratoSubLedgerControl)
-        Dim result As New List(Of VelratoSubLedgerControl)
+    Public Shared Function EligibleControls(scope As VelratoSubLedgerPickScope, role As VelratoSubLedgerPickRole, typeHint As String) As List(Of SilaSubLedgerControl)
+        Dim result As New List(Of SilaSubLedgerControl)
         If scope Is Nothing OrElse Not scope.Enabled Then Return result
         Dim normalized = VelratoSubLedgerControlService.NormalizePartyType(typeHint)
         For Each item In scope.Controls
@@ -344,8 +344,8 @@ Public NotInheritable Class VelratoPartyLinkService
         Return result
     End Function
 
-    Private Shared Function LinkIsAppropriate(link As VelratoPartyLinkInfo,
-                                              controls As IList(Of VelratoSubLedgerControl),
+    Private Shared Function LinkIsAppropriate(link As SilaPartyLinkInfo,
+                                              controls As IList(Of SilaSubLedgerControl),
                                               role As VelratoSubLedgerPickRole,
                                               hint As String,
                                               chosenControlID As Long) As Boolean
@@ -366,8 +366,8 @@ Public NotInheritable Class VelratoPartyLinkService
 
     Public Shared Function DecidePick(cs As String, partyID As Long, scope As VelratoSubLedgerPickScope,
                                       role As VelratoSubLedgerPickRole, typeHint As String,
-                                      chosenControlID As Long) As VelratoPartyPickDecision
-        Dim decision As New VelratoPartyPickDecision()
+                                      chosenControlID As Long) As SilaPartyPickDecision
+        Dim decision As New SilaPartyPickDecision()
         If partyID <= 0 OrElse scope Is Nothing OrElse Not scope.Enabled OrElse Not SchemaReady(cs) Then
             decision.Message = "الأستاذ المساعد غير مفعّل أو بطاقة الجهة غير جاهزة."
             Return decision
@@ -423,7 +423,7 @@ Public NotInheritable Class VelratoPartyLinkService
     ''' <summary>يحل النطاق عبر VelratoSubLedgerPickPolicy ثم يقرر الاختيار.</summary>
     Public Shared Function DecidePick(cs As String, partyID As Long, role As VelratoSubLedgerPickRole,
                                       typeHint As String, callerConditional As String,
-                                      Optional chosenControlID As Long = 0) As VelratoPartyPickDecision
+                                      Optional chosenControlID As Long = 0) As SilaPartyPickDecision
         Return DecidePick(cs, partyID, VelratoSubLedgerPickPolicy.ResolveFor(cs, role, typeHint, callerConditional), role, typeHint, chosenControlID)
     End Function
 

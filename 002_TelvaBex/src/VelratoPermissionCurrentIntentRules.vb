@@ -53,8 +53,8 @@ Friend NotInheritable Class VelratoPermissionCurrentIntentRules
     ''' An FK record is still ACTIVE (a current declaration) when the ready
     ''' resource profile's version matches the record's "profile" binding.
     ''' </summary>
-    Friend Shared Function IsActive(ByVal record As VelratoPermissionPriorMetadata,
-                                    ByVal profile As VelratoRoleResourceProfile) As Boolean
+    Friend Shared Function IsActive(ByVal record As SilaPermissionPriorMetadata,
+                                    ByVal profile As SilaRoleResourceProfile) As Boolean
         Return record IsNot Nothing AndAlso record.Kind = "FK" AndAlso
                profile IsNot Nothing AndAlso profile.Ready AndAlso
                profile.Version > 0 AndAlso
@@ -66,7 +66,7 @@ Friend NotInheritable Class VelratoPermissionCurrentIntentRules
     ''' to the loaded profile version and the committed version is exactly
     ''' one higher.
     ''' </summary>
-    Friend Shared Function MayRetarget(ByVal record As VelratoPermissionPriorMetadata,
+    Friend Shared Function MayRetarget(ByVal record As SilaPermissionPriorMetadata,
                                        ByVal loadedVersion As Integer,
                                        ByVal committedVersion As Integer) As Boolean
         Return record IsNot Nothing AndAlso record.Kind = "FK" AndAlso
@@ -81,7 +81,7 @@ Friend NotInheritable Class VelratoPermissionCurrentIntentRules
     ''' the record's evidence must prove the re-point is intended (d0=1,
     ''' exact value). A record that is not an FK record is rejected.
     ''' </summary>
-    Friend Shared Function RetargetAllowed(ByVal record As VelratoPermissionPriorMetadata,
+    Friend Shared Function RetargetAllowed(ByVal record As SilaPermissionPriorMetadata,
                                            ByVal managed As Boolean,
                                            ByVal desired As Boolean) As Boolean
         ' IsActive and MayRetarget return False for a missing or non-FK record; this throws

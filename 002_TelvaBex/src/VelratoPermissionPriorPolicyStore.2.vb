@@ -35,7 +35,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                        "WITH MemberGroups AS(SELECT GroupNo FROM dbo.TblUser WHERE UserNo=@user UNION SELECT GroupNo FROM dbo.TblUserSecurityRole WHERE UserNo=@user) " &
                        "SELECT m.GroupNo,r.PermissionInstanceID,b.SheetID FROM MemberGroups m LEFT JOIN dbo.TblSecurity r ON r.GroupNo=m.GroupNo LEFT JOIN dbo.TblGroupAndSheet b ON b.GroupNo=m.GroupNo WHERE m.GroupNo>0 ORDER BY m.GroupNo,b.SheetID; END")
         End If
-        Dim company As VelratoPermissionPriorMetadata = Nothing, generation As VelratoPermissionPriorMetadata = Nothing
+        Dim company As SilaPermissionPriorMetadata = Nothing, generation As SilaPermissionPriorMetadata = Nothing
         ' The value "administrator" is used only when userNo is 0, because no user row is read
         ' then.
         Dim userInstance As String = "administrator", modeState As Object = Nothing
@@ -206,7 +206,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                                           transaction As SqlTransaction,
                                           principalType As Integer,
                                           principalID As Long,
-                                          record As VelratoPermissionPriorMetadata,
+                                          record As SilaPermissionPriorMetadata,
                                           expectedRevision As Integer)
         RequireTransaction(connection, transaction)
         ' Only these kinds can be rewritten through this path. Any other kind, or a null record,
@@ -244,7 +244,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         End Using
     End Sub
 
-    Friend Shared Sub BindRuntimeSnapshot(snapshot As VelratoPermissionSnapshot,
+    Friend Shared Sub BindRuntimeSnapshot(snapshot As SilaPermissionSnapshot,
                                           connection As SqlConnection,
                                           transaction As SqlTransaction)
         RequireTransaction(connection, transaction)
@@ -271,7 +271,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             ' Role records are keyed by the role's instance guid, so records written for an
             ' earlier instance of the same GroupNo are not matched.
             Dim roleFacts = RequireRecord(seeded, 1, role.GroupNo, VelratoPermissionPriorPolicy.StorageKey("RH", String.Empty, roleKey))
-            facts.RoleFacts.Add(New VelratoPriorPolicyRoleFacts() With {.GroupNo = role.GroupNo,
+            facts.RoleFacts.Add(New SilaPriorPolicyRoleFacts() With {.GroupNo = role.GroupNo,
                                                                      .PriorHasAnyGrantOrScopeRow = roleFacts.Fields("pc") = "1",
                                                                      .HistoricalScreenAudit = roleFacts.Fields("ps") = "1"})
             BindRoleCapacities(role, roleKey, seeded)
@@ -285,7 +285,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             If definition Is Nothing OrElse Not String.Equals(key, definition.PermissionKey, StringComparison.OrdinalIgnoreCase) OrElse
                Convert.ToInt32(row("Effect"), Globalization.CultureInfo.InvariantCulture) <> 1 OrElse
                IsDBNull(row("UpdatedAt")) OrElse IsDBNull(row("UpdatedBy")) Then Continue For
-            Dim record As VelratoPermissionPriorMetadata = Nothing
+            Dim record As SilaPermissionPriorMetadata = Nothing
             ' The UK record is preferred and UC is the fallback, both stored under principal type
             ' 2 for this user.
             seeded.TryGetValue(IndexPrefix(2, snapshot.UserNo) &

@@ -9,9 +9,9 @@ Imports System.Data.SqlClient
 
 Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
 
-    Private Shared Sub BindRoleCapacities(role As VelratoRoleSnapshot,
+    Private Shared Sub BindRoleCapacities(role As SilaRoleSnapshot,
                                           instance As String,
-                                          records As IDictionary(Of String, VelratoPermissionPriorMetadata))
+                                          records As IDictionary(Of String, SilaPermissionPriorMetadata))
         Dim rolePeople =
             RequireRecord(records, 1, role.GroupNo, VelratoPermissionPriorPolicy.StorageKey("RH", String.Empty, instance))
         role.LegacyShowAllDocuments = rolePeople.Fields("all") = "1"
@@ -19,7 +19,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         For Each saved In role.Profiles
             Dim definition = VelratoPermissionCatalog.ResourceDefinitions(saved.Key).FirstOrDefault()
             If definition Is Nothing Then Continue For
-            Dim action As VelratoPermissionPriorMetadata = Nothing
+            Dim action As SilaPermissionPriorMetadata = Nothing
             If records.TryGetValue(
                    IndexPrefix(1, role.GroupNo) &
                    VelratoPermissionPriorPolicy.StorageKey("AC", definition.ResourceKey, instance),
@@ -40,8 +40,8 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         For Each definition In VelratoPermissionCatalog.All
             Dim key = definition.PermissionKey.ToLowerInvariant()
             Dim basis = VelratoPermissionCatalog.CapacityBasisKey(definition).ToLowerInvariant()
-            Dim current As VelratoPermissionPriorMetadata = Nothing
-            Dim profile As VelratoRoleResourceProfile = Nothing
+            Dim current As SilaPermissionPriorMetadata = Nothing
+            Dim profile As SilaRoleResourceProfile = Nothing
             ' When the capacity basis equals the permission key, a single lookup avoids checking
             ' the same record twice. Otherwise the permission key is tried first and the basis is
             ' the fallback.
@@ -61,7 +61,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                         current)
                 Else
                     If reviewedRoleResources IsNot Nothing Then
-                        Dim reviewed As VelratoPermissionPriorMetadata = Nothing
+                        Dim reviewed As SilaPermissionPriorMetadata = Nothing
                         records.TryGetValue(
                             IndexPrefix(1, role.GroupNo) &
                             VelratoPermissionPriorPolicy.StorageKey("RA", priorKey, instance),
@@ -85,7 +85,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                         current)
                 End If
             Next
-            Dim keyOnly As VelratoPermissionPriorMetadata = Nothing
+            Dim keyOnly As SilaPermissionPriorMetadata = Nothing
             ' An active FK record overrides whatever the RF, RA or LC lookup chose. The profile
             ' left from the loop is used here and may be Nothing.
             If records.TryGetValue(
@@ -93,7 +93,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                    VelratoPermissionPriorPolicy.StorageKey("FK", key, instance),
                    keyOnly) AndAlso VelratoPermissionCurrentIntentRules.IsActive(keyOnly, profile) Then _
                 current = keyOnly
-            Dim historyKey As VelratoPermissionPriorMetadata = Nothing
+            Dim historyKey As SilaPermissionPriorMetadata = Nothing
             If records.TryGetValue(
                    IndexPrefix(1, role.GroupNo) &
                    VelratoPermissionPriorPolicy.StorageKey("RK", key, instance),
@@ -142,7 +142,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             End Function
     End Sub
 
-    Friend Shared Sub PopulateRoleEditor(result As VelratoPermissionV2Repository.VelratoRoleProfileLoadResult,
+    Friend Shared Sub PopulateRoleEditor(result As SilaPermissionV2Repository.VelratoRoleProfileLoadResult,
                                          connection As SqlConnection,
                                          transaction As SqlTransaction,
                                          groupNo As Long)
@@ -153,7 +153,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         Dim editor = RequireRecord(records, 1, 0, VelratoPermissionPriorPolicy.StorageKey("CO", "", ""))
         Dim rolePeople = RequireRecord(records, 1, groupNo,
             VelratoPermissionPriorPolicy.StorageKey("RH", String.Empty, stamp.RoleInstance.ToString("N")))
-        Dim role As New VelratoRoleSnapshot With {
+        Dim role As New SilaRoleSnapshot With {
             .GroupNo = groupNo,
             .Grants = New HashSet(Of String)(result.Grants, StringComparer.OrdinalIgnoreCase)
         }
@@ -162,7 +162,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             ' A resource with no recorded version keeps version 0.
             result.ProfileVersions.TryGetValue(scope.Key, version)
             role.Profiles(scope.Key) =
-                New VelratoRoleResourceProfile With {.HasRow = True,
+                New SilaRoleResourceProfile With {.HasRow = True,
                                                   .Ready = result.ReadyResources.Contains(scope.Key),
                                                   .Version = version,
                                                   .ScopeMode = scope.Value}
@@ -213,7 +213,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                                                     transaction As SqlTransaction,
                                                     groupNo As Long,
                                                     editorAllowed As ISet(Of String)) _
-                                                    As Dictionary(Of String, VelratoPermissionRoleKeyEditState)
+                                                    As Dictionary(Of String, SilaPermissionRoleKeyEditState)
         RequireTransaction(connection, transaction)
         Dim grants = ReadTable(connection, transaction, "TblSecurityPermission")
         Dim dataScopes = ReadTable(connection, transaction, SeededTable)
@@ -221,7 +221,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         Dim instance = NativeIdentities(
             ReadTable(connection, transaction, "TblSecurity"), "GroupNo")(groupNo).ToString("N")
         Dim result _
-            As New Dictionary(Of String, VelratoPermissionRoleKeyEditState)(StringComparer.OrdinalIgnoreCase)
+            As New Dictionary(Of String, SilaPermissionRoleKeyEditState)(StringComparer.OrdinalIgnoreCase)
         For Each definition In
             VelratoPermissionCatalog.All.Where(Function(item) VelratoPermissionCatalog.IsKeyOnlyRoleDefinition(item))
             Dim editKey = definition.PermissionKey
@@ -251,7 +251,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             ' The witness is stored with whether the editor may change the key, so a later commit
             ' can test for drift.
             result.Add(editKey,
-                       New VelratoPermissionRoleKeyEditState(
+                       New SilaPermissionRoleKeyEditState(
                            editKey,
                            editorAllowed.Contains(editKey),
                            FingerprintRows(editedGrants) & ":" & FingerprintRows(editedScopes)))
@@ -263,10 +263,10 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                                                transaction As SqlTransaction,
                                                groupNo As Long,
                                                changes As IDictionary(Of String, Boolean),
-                                               expectedStates As IDictionary(Of String, VelratoPermissionRoleKeyEditState),
+                                               expectedStates As IDictionary(Of String, SilaPermissionRoleKeyEditState),
                                                managedKeys As ISet(Of String),
                                                actorUserNo As Long,
-                                               expected As VelratoPermissionRoleEditStamp)
+                                               expected As SilaPermissionRoleEditStamp)
         ' With no changes there is no stamp check and nothing is written.
         If changes Is Nothing OrElse changes.Count = 0 Then Exit Sub
         AssertRoleEditStamp(connection, transaction, groupNo, expected)
@@ -275,8 +275,8 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         Dim current =
             CaptureRoleKeyEditStates(connection, transaction, groupNo, New HashSet(Of String)(StringComparer.OrdinalIgnoreCase))
         For Each item In changes
-            Dim expectedState As VelratoPermissionRoleKeyEditState = Nothing
-            Dim actual As VelratoPermissionRoleKeyEditState = Nothing
+            Dim expectedState As SilaPermissionRoleKeyEditState = Nothing
+            Dim actual As SilaPermissionRoleKeyEditState = Nothing
             ' Every change is checked before anything is written, so one stale or unmanaged key
             ' rejects the whole batch. A key passes only if it is managed and key-only, has a
             ' captured state under the same key, and its current witness still equals the captured
@@ -302,7 +302,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             StringComparer.Ordinal)
         For Each item In changes
             Dim key = item.Key.ToLowerInvariant()
-            Dim prior As VelratoPermissionPriorMetadata = Nothing
+            Dim prior As SilaPermissionPriorMetadata = Nothing
             scopesByKeyBefore.TryGetValue(
                 IndexPrefix(1, groupNo) & VelratoPermissionPriorPolicy.StorageKey("RK", key, instance), prior)
             Dim previousRevision = If(prior Is Nothing, 0, prior.Revision)
@@ -393,7 +393,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                                                           managedResources As ISet(Of String),
                                                           reviewedResources As ISet(Of String),
                                                           actionResources As IEnumerable(Of String),
-                                                          expected As VelratoPermissionRoleEditStamp) _
+                                                          expected As SilaPermissionRoleEditStamp) _
                                                           As Tuple(Of HashSet(Of String), String)
         Dim scopes = ReadTable(connection, transaction, SeededTable)
         Dim existingResources =
@@ -461,7 +461,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                                                 transaction As SqlTransaction,
                                                 groupNo As Long,
                                                 changes As IDictionary(Of String, Boolean),
-                                                expected As VelratoPermissionRoleEditStamp) As String
+                                                expected As SilaPermissionRoleEditStamp) As String
         ' No changes give an empty witness without reading any table.
         If changes Is Nothing OrElse changes.Count = 0 Then Return String.Empty
         ' Changed keys are lowercased once and compared ordinally against lowercased row keys, so

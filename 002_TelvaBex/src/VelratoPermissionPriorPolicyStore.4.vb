@@ -9,7 +9,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         transaction As SqlTransaction,
         groupNo As Long,
         changes As IDictionary(Of String, Boolean),
-        expected As VelratoPermissionRoleEditStamp)
+        expected As SilaPermissionRoleEditStamp)
 
         ' Null or empty changes return before the stamp is checked, so nothing is verified.
         If changes Is Nothing OrElse changes.Count = 0 Then Return

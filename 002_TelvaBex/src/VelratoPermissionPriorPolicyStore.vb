@@ -12,12 +12,12 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
     Private Shared Sub CommitUserAssignmentsCore(
         ByVal connection As SqlConnection,
         ByVal transaction As SqlTransaction,
-        ByVal expected As VelratoPermissionUserEditStamp,
+        ByVal expected As SilaPermissionUserEditStamp,
         ByVal roleNumbers As IEnumerable(Of Long),
         ByVal requestedEffects As IDictionary(Of String, VelratoPermissionEffect),
         ByVal reviewedKeys As IEnumerable(Of String),
         ByVal actorUserNo As Long,
-        ByVal validatedProfile As VelratoPermissionUserWriteContext)
+        ByVal validatedProfile As SilaPermissionUserWriteContext)
         ' An actor number of 0 is accepted. Only negative values are rejected.
         If expected Is Nothing OrElse actorUserNo < 0 Then Throw Invalid("EXPECTED_USER_STAMP_REQUIRED")
         Dim roles As New HashSet(Of Long)(If(roleNumbers, Enumerable.Empty(Of Long)()))
@@ -81,7 +81,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             Dim wasMember = expected.RoleInstances.ContainsKey(groupNo)
             Dim isMember = roles.Contains(groupNo)
             If wasMember <> isMember Then
-                Dim roleRecord As VelratoPermissionPriorMetadata = Nothing
+                Dim roleRecord As SilaPermissionPriorMetadata = Nothing
                 metadata.TryGetValue(IndexPrefix(2, expected.UserNo) & VelratoPermissionPriorPolicy.StorageKey("MN", groupNo.ToString(CultureInfo.InvariantCulture), userText), roleRecord)
                 ' A missing record means revision 0. Example: stored revision 3 writes revision 4
                 ' and passes 3 as the expected previous revision.
@@ -176,7 +176,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                 End If
 
                 ' A changed/intentionally confirmed user key is durable user-edit write state.
-                Dim record As VelratoPermissionPriorMetadata = Nothing
+                Dim record As SilaPermissionPriorMetadata = Nothing
                 metadata.TryGetValue(IndexPrefix(2, expected.UserNo) & VelratoPermissionPriorPolicy.StorageKey("UK", key, userText), record)
                 Dim previousRevision = If(record Is Nothing, 0, record.Revision)
                 WriteCurrentRecord(connection, transaction, 2, expected.UserNo, VelratoPermissionPriorPolicy.CreateRecord(
@@ -231,7 +231,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         ByVal transaction As SqlTransaction,
         ByVal groupNo As Long,
         ByVal resources As IEnumerable(Of String),
-        ByVal expected As VelratoPermissionRoleEditStamp,
+        ByVal expected As SilaPermissionRoleEditStamp,
         Optional ByVal semanticVersions As IDictionary(Of String, Integer) = Nothing)
         AssertRoleEditStamp(connection, transaction, groupNo, expected)
         Dim metadata = IndexMetadata(ReadTable(connection, transaction, SeededTable))
@@ -260,8 +260,8 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             If scopeRow IsNot Nothing AndAlso Convert.ToBoolean(scopeRow("ProfileReady"), CultureInfo.InvariantCulture) Then Continue For
             For Each definition In definitions
                 Dim permissionKey = definition.PermissionKey.ToLowerInvariant()
-                Dim headRecord As VelratoPermissionPriorMetadata = Nothing
-                Dim capacityRecord As VelratoPermissionPriorMetadata = Nothing
+                Dim headRecord As SilaPermissionPriorMetadata = Nothing
+                Dim capacityRecord As SilaPermissionPriorMetadata = Nothing
                 ' Fine replacement beats coarse capacity.
                 Dim capacityKey = VelratoPermissionCatalog.CapacityBasisKey(definition).ToLowerInvariant()
                 ' Lookup order is RA for the exact key, then RA for the capacity basis key, then

@@ -99,7 +99,7 @@ Public NotInheritable Class VelratoPermissionActionContract
     End Function
 
     Public Shared Function CanSupply(
-        role As VelratoRoleResourceInput,
+        role As SilaRoleResourceInput,
         definition As VelratoPermissionDefinition) As Boolean
         If role Is Nothing OrElse definition Is Nothing Then
             Return False
@@ -127,7 +127,7 @@ Public NotInheritable Class VelratoPermissionActionContract
     ''' resource is not on version 2 and the role can supply that action.
     ''' </summary>
     Friend Shared Function ResolveForAuthorization(
-        role As VelratoRoleResourceInput,
+        role As SilaRoleResourceInput,
         definition As VelratoPermissionDefinition) As VelratoPermissionDefinition
         If role Is Nothing OrElse definition Is Nothing Then
             Return Nothing
@@ -186,7 +186,7 @@ Public NotInheritable Class VelratoPermissionActionContract
     ''' version-2 EditDraft and EditApproved actions do as well.
     ''' </summary>
     Friend Shared Function RequiresViewForAuthorization(
-        role As VelratoRoleResourceInput,
+        role As SilaRoleResourceInput,
         definition As VelratoPermissionDefinition) As Boolean
         ' The view requirement is judged on the resolved definition, not the requested one. When
         ' nothing resolves, no view requirement is reported.

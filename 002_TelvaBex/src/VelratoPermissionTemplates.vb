@@ -7,7 +7,7 @@ Public NotInheritable Class VelratoPermissionTemplates
     Private Sub New()
     End Sub
 
-    Private Shared Sub Documents(ByVal profile As VelratoPermissionTemplateProfile,
+    Private Shared Sub Documents(ByVal profile As SilaPermissionTemplateProfile,
                                  ByVal resources As String,
                                  ByVal actions As String)
         ' The actions string is split again for each resource, so every resource gets its own
@@ -18,7 +18,7 @@ Public NotInheritable Class VelratoPermissionTemplates
         Next
     End Sub
 
-    Private Shared Sub Keys(ByVal profile As VelratoPermissionTemplateProfile, ByVal keys As String)
+    Private Shared Sub Keys(ByVal profile As SilaPermissionTemplateProfile, ByVal keys As String)
         ' Keys must also be separated by single spaces, because a double space yields an empty
         ' entry.
         For Each key As String In keys.Split(" "c)
@@ -31,11 +31,11 @@ Public NotInheritable Class VelratoPermissionTemplates
     ''' each other. The add order is the order Names and the lookups see, with the administration
     ''' template first.
     ''' </summary>
-    Public Shared Function Profiles() As List(Of VelratoPermissionTemplateProfile)
-        Dim result As New List(Of VelratoPermissionTemplateProfile)
+    Public Shared Function Profiles() As List(Of SilaPermissionTemplateProfile)
+        Dim result As New List(Of SilaPermissionTemplateProfile)
         Dim add = Function(name As String, scope As String, denied As String,
-                           dataScope As VelratoPermissionDataScope) As VelratoPermissionTemplateProfile
-            Dim profile As New VelratoPermissionTemplateProfile(name, scope, denied, dataScope)
+                           dataScope As VelratoPermissionDataScope) As SilaPermissionTemplateProfile
+            Dim profile As New SilaPermissionTemplateProfile(name, scope, denied, dataScope)
             result.Add(profile)
             Return profile
         End Function
@@ -284,8 +284,8 @@ Public NotInheritable Class VelratoPermissionTemplates
     Public Shared Function BuildPlan(ByVal templateName As String,
                                       ByVal scopeAvailable As Func(Of String, Boolean),
                                       ByVal keyAvailable As Func(Of String, Boolean),
-                                      ByVal v2Enabled As Boolean) As VelratoPermissionTemplatePlan
-        Dim result As New VelratoPermissionTemplatePlan
+                                      ByVal v2Enabled As Boolean) As SilaPermissionTemplatePlan
+        Dim result As New SilaPermissionTemplatePlan
         ' Columns are added before any early return, so every plan carries a four-column table.
         ' Every Rows.Add below must pass its values in this order.
         result.Preview.Columns.Add("Resource", GetType(String))
@@ -522,9 +522,9 @@ Public NotInheritable Class VelratoPermissionTemplates
     ''' Only the name and the administration flag are carried over; the other eight arguments are
     ''' Nothing.
     ''' </summary>
-    Public Shared Function LegacyDefinitions() As List(Of VelratoPermissionTemplateDefinition)
+    Public Shared Function LegacyDefinitions() As List(Of SilaPermissionTemplateDefinition)
         Return Profiles().
-            Select(Function(profile) New VelratoPermissionTemplateDefinition(
+            Select(Function(profile) New SilaPermissionTemplateDefinition(
                 profile.Name, profile.Name = AdministrationTemplate,
                 Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)).
             ToList
@@ -534,7 +534,7 @@ Public NotInheritable Class VelratoPermissionTemplates
     ''' The match is case-insensitive and returns Nothing when no template matches. All profiles are
     ''' rebuilt on each call.
     ''' </summary>
-    Public Shared Function FindLegacy(ByVal templateName As String) As VelratoPermissionTemplateDefinition
+    Public Shared Function FindLegacy(ByVal templateName As String) As SilaPermissionTemplateDefinition
         Return LegacyDefinitions().
             FirstOrDefault(Function(item) String.Equals(
                 item.TemplateName, templateName, StringComparison.OrdinalIgnoreCase))

@@ -208,14 +208,14 @@ Public NotInheritable Class VelratoPortableRestoreService
     ''' This overload demands an authorization. The public overload passes Nothing and skips the
     ''' checks.
     ''' </summary>
-    Friend Shared Sub RestoreCurrent(ByVal connectionString As String, ByVal path As String, ByVal registry As String, ByVal authorization As VelratoLocalRestoreAuthorization)
+    Friend Shared Sub RestoreCurrent(ByVal connectionString As String, ByVal path As String, ByVal registry As String, ByVal authorization As SilaLocalRestoreAuthorization)
         If authorization Is Nothing Then
             Throw New UnauthorizedAccessException("لم يكتمل تأكيد المستخدم الحالي للاستعادة.")
         End If
         RestoreCurrentCore(connectionString, path, registry, authorization)
     End Sub
 
-    Private Shared Sub RestoreCurrentCore(ByVal connectionString As String, ByVal path As String, ByVal registry As String, ByVal authorization As VelratoLocalRestoreAuthorization)
+    Private Shared Sub RestoreCurrentCore(ByVal connectionString As String, ByVal path As String, ByVal registry As String, ByVal authorization As SilaLocalRestoreAuthorization)
         Dim target = CurrentDatabase(connectionString, registry)
         ' A database left offline or single-user by an earlier failure is reset before the checks.
         Call ReleaseStuckDatabase(connectionString, target)
@@ -255,7 +255,7 @@ Public NotInheritable Class VelratoPortableRestoreService
     ''' sysname limit, and must not be a system database or the registry database, compared
     ''' case-insensitively.
     ''' </summary>
-    Private Shared Sub RestoreCore(ByVal connectionString As String, ByVal path As String, ByVal target As String, ByVal displayName As String, ByVal replace As Boolean, ByVal registry As String, ByVal requireExisting As Boolean, ByVal authorization As VelratoLocalRestoreAuthorization)
+    Private Shared Sub RestoreCore(ByVal connectionString As String, ByVal path As String, ByVal target As String, ByVal displayName As String, ByVal replace As Boolean, ByVal registry As String, ByVal requireExisting As Boolean, ByVal authorization As SilaLocalRestoreAuthorization)
         If String.IsNullOrWhiteSpace(target) OrElse target.Length > 128 OrElse
            {"master", "model", "msdb", "tempdb", registry}.Contains(target, StringComparer.OrdinalIgnoreCase) Then
             Throw New IO.InvalidDataException("لا يمكن الاستعادة في قاعدة الدليل أو قواعد النظام.")

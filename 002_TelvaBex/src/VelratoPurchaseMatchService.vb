@@ -197,7 +197,7 @@ Public NotInheritable Class VelratoPurchaseMatchService
             RequireOpen(connection, transaction)
 
             Dim result As New VelratoPurchaseMatchResult()
-            Dim settings As VelratoOrderWorkflowSettingsSnapshot =
+            Dim settings As SilaOrderWorkflowSettingsSnapshot =
                 VelratoOrderWorkflowSettings.Read(connection, transaction)
             ' The tolerance is set before the early returns, so WorkflowOff and other
             ' non-evaluated results still carry it.
@@ -274,7 +274,7 @@ Public NotInheritable Class VelratoPurchaseMatchService
             ' لكل بند أمر: المفوتَر في كل الفواتير مقابل المطلوب أو المستلَم
             ' حسب سياسة الفوترة للأمر.
             For Each group In links.AsEnumerable() _
-                .Select(Function(row) New VelratoDocumentKey(
+                .Select(Function(row) New SilaDocumentKey(
                                     ToLong(row("SourceDocType")),
                                     ToLong(row("SourceFatoraID")))) _
                 .Distinct().ToList()

@@ -24,13 +24,13 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
 
     Public Shared Function TryProcessMessage(chatId As Long,
                                              userText As String,
-                                             logContext As VelratoAiLogContext,
-                                             ByRef result As VelratoProcessResult) As Boolean
+                                             logContext As SilaAiLogContext,
+                                             ByRef result As SilaProcessResult) As Boolean
         result = Nothing
         Dim text = If(userText, "").Trim()
         If text = "" Then Return False
 
-        Dim pending As VelratoPendingPlanSession = Nothing
+        Dim pending As SilaPendingPlanSession = Nothing
         Dim pendingMessage As String = ""
         If VelratoAiSessionStore.TryGetLatestPendingPlanByChat(chatId, pending, pendingMessage) AndAlso
            pending IsNot Nothing AndAlso
@@ -48,40 +48,40 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
 
     Public Shared Function ProcessCallback(chatId As Long,
                                            callbackData As String,
-                                           logContext As VelratoAiLogContext) As VelratoProcessResult
+                                           logContext As SilaAiLogContext) As SilaProcessResult
         Dim parts = If(callbackData, "").Split("|"c)
         If parts.Length <> 4 OrElse Not IsCallbackAction(parts(0)) Then
-            Return VelratoProcessResult.CreateFailure(T("invalid_callback"), "")
+            Return SilaProcessResult.CreateFailure(T("invalid_callback"), "")
         End If
 
         Dim sessionId = If(parts(1), "").Trim()
         Dim action = If(parts(2), "").Trim().ToLowerInvariant()
         Dim value = If(parts(3), "").Trim()
 
-        Dim pending As VelratoPendingPlanSession = Nothing
+        Dim pending As SilaPendingPlanSession = Nothing
         Dim pendingMessage As String = ""
         If Not VelratoAiSessionStore.TryGetPendingPlan(sessionId, chatId, pending, pendingMessage) OrElse pending Is Nothing Then
-            Return VelratoProcessResult.CreateFailure(T("expired"), "")
+            Return SilaProcessResult.CreateFailure(T("expired"), "")
         End If
 
         If Not String.Equals(If(pending.RouteType, ""), RouteType, StringComparison.OrdinalIgnoreCase) Then
-            Return VelratoProcessResult.CreateFailure(T("expired"), "")
+            Return SilaProcessResult.CreateFailure(T("expired"), "")
         End If
 
         Dim draft = LoadDraft(pending)
         If draft Is Nothing Then
             VelratoAiSessionStore.RemovePendingPlan(sessionId)
-            Return VelratoProcessResult.CreateFailure(T("cannot_continue"), "")
+            Return SilaProcessResult.CreateFailure(T("cannot_continue"), "")
         End If
 
         Select Case action
             Case "cancel"
                 VelratoAiSessionStore.RemovePendingPlan(sessionId)
-                Return VelratoProcessResult.CreateSuccess(T("cancelled"), "", 0, "", "", "", "", "application/pdf")
+                Return SilaProcessResult.CreateSuccess(T("cancelled"), "", 0, "", "", "", "", "application/pdf")
 
             Case PendingAccount, "acct"
                 Dim accountId = SafeInt(value)
-                If accountId <= 0 Then Return VelratoProcessResult.CreateFailure(T("invalid_account"), "")
+                If accountId <= 0 Then Return SilaProcessResult.CreateFailure(T("invalid_account"), "")
                 Dim selectedAccount = FindOption(pending.Options, accountId)
                 draft.AccountId = accountId
                 draft.AccountName = If(If(selectedAccount Is Nothing, "", selectedAccount.Label), "")
@@ -158,18 +158,18 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
                 Return SaveAndAsk(chatId, draft, PendingPeriodMode, T("ask_receipt_range"), Nothing)
 
             Case Else
-                Return VelratoProcessResult.CreateFailure(T("invalid_callback"), "")
+                Return SilaProcessResult.CreateFailure(T("invalid_callback"), "")
         End Select
     End Function
 
     Private Shared Function ContinueFromText(chatId As Long,
-                                             pending As VelratoPendingPlanSession,
+                                             pending As SilaPendingPlanSession,
                                              text As String,
-                                             logContext As VelratoAiLogContext) As VelratoProcessResult
+                                             logContext As SilaAiLogContext) As SilaProcessResult
         Dim draft = LoadDraft(pending)
         If draft Is Nothing Then
             VelratoAiSessionStore.RemovePendingPlan(pending.SessionId)
-            Return VelratoProcessResult.CreateFailure(T("cannot_continue"), "")
+            Return SilaProcessResult.CreateFailure(T("cannot_continue"), "")
         End If
 
         Select Case (If(pending.LastPromptType, "")).Trim().ToLowerInvariant()
@@ -210,10 +210,10 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
     End Function
 
     Private Shared Function Advance(chatId As Long,
-                                    draft As VelratoReceiptBatchPrintDraft,
-                                    previousSession As VelratoPendingPlanSession,
-                                    logContext As VelratoAiLogContext) As VelratoProcessResult
-        If draft Is Nothing Then Return VelratoProcessResult.CreateFailure(T("cannot_prepare"), "")
+                                    draft As SilaReceiptBatchPrintDraft,
+                                    previousSession As SilaPendingPlanSession,
+                                    logContext As SilaAiLogContext) As SilaProcessResult
+        If draft Is Nothing Then Return SilaProcessResult.CreateFailure(T("cannot_prepare"), "")
 
         If draft.Plan Is Nothing Then draft.Plan = BuildBasePlan(If(draft.OriginalText, ""))
 
@@ -237,14 +237,14 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
 
         Dim authError As String = ""
         If Not VelratoPermissionService.AuthorizePlan(chatId, draft.Plan, logContext, authError) Then
-            Return VelratoProcessResult.CreateFailure(If(String.IsNullOrWhiteSpace(authError), U(""), authError), "")
+            Return SilaProcessResult.CreateFailure(If(String.IsNullOrWhiteSpace(authError), U(""), authError), "")
         End If
 
         Return ExecuteBatchPrint(chatId, draft, logContext, True)
     End Function
 
     Private Shared Function BuildInitialDraft(text As String,
-                                              logContext As VelratoAiLogContext) As VelratoReceiptBatchPrintDraft
+                                              logContext As SilaAiLogContext) As SilaReceiptBatchPrintDraft
         Dim plan = BuildBasePlan(text)
         plan = VelratoQueryPlanNormalizer.Normalize(plan, logContext)
         plan = VelratoBusinessRuleEnricher.Enrich(plan, logContext)
@@ -252,7 +252,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         ApplyReceiptNumberRange(plan, text, logContext)
         ApplyDocumentTypeFromText(plan, text)
 
-        Dim draft As New VelratoReceiptBatchPrintDraft With {
+        Dim draft As New SilaReceiptBatchPrintDraft With {
             .OriginalText = text,
             .AccountText = ExtractAccountText(text),
             .ReceiptKind = DetectReceiptKind(text),
@@ -265,8 +265,8 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         Return draft
     End Function
 
-    Private Shared Function BuildBasePlan(text As String) As VelratoQueryPlan
-        Return New VelratoQueryPlan With {
+    Private Shared Function BuildBasePlan(text As String) As SilaQueryPlan
+        Return New SilaQueryPlan With {
             .UserText = If(text, ""),
             .IntentType = "query",
             .Domain = "receipts",
@@ -281,8 +281,8 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
     End Function
 
     Private Shared Function ResolveOrAskAccount(chatId As Long,
-                                                draft As VelratoReceiptBatchPrintDraft,
-                                                logContext As VelratoAiLogContext) As VelratoProcessResult
+                                                draft As SilaReceiptBatchPrintDraft,
+                                                logContext As SilaAiLogContext) As SilaProcessResult
         If String.IsNullOrWhiteSpace(draft.AccountText) Then
             Return SaveAndAsk(chatId, draft, PendingAccount, T("ask_account"), Nothing)
         End If
@@ -303,19 +303,19 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         If resolved IsNot Nothing AndAlso resolved.Suggestions IsNot Nothing AndAlso resolved.Suggestions.Count > 0 Then
             Dim pendingAccounts = SaveDraftSession(chatId, draft, PendingAccount, resolved.Suggestions)
             Dim keyboard = BuildCustomPicker(pendingAccounts.SessionId, PendingAccount, resolved.Suggestions, logContext)
-            Return VelratoProcessResult.CreateNeedUserPick(T("choose_account"), keyboard, pendingAccounts)
+            Return SilaProcessResult.CreateNeedUserPick(T("choose_account"), keyboard, pendingAccounts)
         End If
 
         Return SaveAndAsk(chatId, draft, PendingAccount, T("account_not_found"), Nothing)
     End Function
 
     Private Shared Function ResolveOrAskBooks(chatId As Long,
-                                              draft As VelratoReceiptBatchPrintDraft,
-                                              logContext As VelratoAiLogContext) As VelratoProcessResult
+                                              draft As SilaReceiptBatchPrintDraft,
+                                              logContext As SilaAiLogContext) As SilaProcessResult
         If VelratoSqlFilterBuilder.GetFilterValue(draft.Plan, "document_type") <> "" Then Return Nothing
 
         Dim options = VelratoSheetResolver.GetReceiptSheetOptions(If(draft.ReceiptKind, ""), If(draft.OriginalText, ""), logContext)
-        If options Is Nothing OrElse options.Count = 0 Then Return VelratoProcessResult.CreateFailure(T("no_books"), "")
+        If options Is Nothing OrElse options.Count = 0 Then Return SilaProcessResult.CreateFailure(T("no_books"), "")
 
         draft.BookOptions = options
         If options.Count = 1 Then
@@ -333,8 +333,8 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
     End Function
 
     Private Shared Function ShowBookPicker(chatId As Long,
-                                           draft As VelratoReceiptBatchPrintDraft,
-                                           logContext As VelratoAiLogContext) As VelratoProcessResult
+                                           draft As SilaReceiptBatchPrintDraft,
+                                           logContext As SilaAiLogContext) As SilaProcessResult
         Dim pending = SaveDraftSession(chatId, draft, PendingBooks, draft.BookOptions)
         Dim rows As New List(Of InlineKeyboardButton())
         For Each bookOption As VelratoSuggestionOption In If(draft.BookOptions, New List(Of VelratoSuggestionOption))
@@ -350,12 +350,12 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
             VelratoTelegramInlinePicker.BuildCallbackButton(T("continue"), "rcptpb|" & pending.SessionId & "|continue|0", logContext)
         })
         rows.Add(New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton(T("cancel"), "rcptpb|" & pending.SessionId & "|cancel|0", logContext)})
-        Return VelratoProcessResult.CreateNeedUserPick(T("choose_books"), New InlineKeyboardMarkup(rows), pending)
+        Return SilaProcessResult.CreateNeedUserPick(T("choose_books"), New InlineKeyboardMarkup(rows), pending)
     End Function
 
     Private Shared Function ShowPeriodModePicker(chatId As Long,
-                                                 draft As VelratoReceiptBatchPrintDraft,
-                                                 logContext As VelratoAiLogContext) As VelratoProcessResult
+                                                 draft As SilaReceiptBatchPrintDraft,
+                                                 logContext As SilaAiLogContext) As SilaProcessResult
         Dim pending = SaveDraftSession(chatId, draft, PendingPeriodMode, Nothing)
         Dim rows As New List(Of InlineKeyboardButton())
         rows.Add(New InlineKeyboardButton() {
@@ -371,15 +371,15 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
             rows.Add(New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton(T("edit_books"), "rcptpb|" & pending.SessionId & "|editbooks|0", logContext)})
         End If
         rows.Add(New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton(T("cancel"), "rcptpb|" & pending.SessionId & "|cancel|0", logContext)})
-        Return VelratoProcessResult.CreateNeedUserPick(
+        Return SilaProcessResult.CreateNeedUserPick(
             String.Format(CultureInfo.InvariantCulture, T("period_message"), DescribeSelectedBooks(draft)),
             New InlineKeyboardMarkup(rows),
             pending)
     End Function
 
     Private Shared Function ShowLimitConfirmation(chatId As Long,
-                                                  draft As VelratoReceiptBatchPrintDraft,
-                                                  logContext As VelratoAiLogContext) As VelratoProcessResult
+                                                  draft As SilaReceiptBatchPrintDraft,
+                                                  logContext As SilaAiLogContext) As SilaProcessResult
         Dim pending = SaveDraftSession(chatId, draft, PendingLimitConfirm, Nothing)
         Dim limit = VelratoReportOutputPolicy.InvoiceDetailBatchLimit
         Dim matchedCount = If(draft Is Nothing OrElse draft.MatchedCount <= 0, limit + 1, draft.MatchedCount)
@@ -398,26 +398,26 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         End If
         rows.Add(New InlineKeyboardButton() {VelratoTelegramInlinePicker.BuildCallbackButton(T("cancel"), "rcptpb|" & pending.SessionId & "|cancel|0", logContext)})
         Dim message = T("found_prefix") & Math.Max(0, matchedCount).ToString(CultureInfo.InvariantCulture) & T("safe_limit_mid") & limit.ToString(CultureInfo.InvariantCulture) & T("safe_limit_suffix")
-        Return VelratoProcessResult.CreateNeedUserPick(message, New InlineKeyboardMarkup(rows), pending)
+        Return SilaProcessResult.CreateNeedUserPick(message, New InlineKeyboardMarkup(rows), pending)
     End Function
 
     Private Shared Function SaveAndAsk(chatId As Long,
-                                       draft As VelratoReceiptBatchPrintDraft,
+                                       draft As SilaReceiptBatchPrintDraft,
                                        pendingType As String,
                                        message As String,
-                                       options As IEnumerable(Of VelratoSuggestionOption)) As VelratoProcessResult
+                                       options As IEnumerable(Of VelratoSuggestionOption)) As SilaProcessResult
         Dim pending = SaveDraftSession(chatId, draft, pendingType, options)
-        Return VelratoProcessResult.CreateNeedUserPick(message, Nothing, pending)
+        Return SilaProcessResult.CreateNeedUserPick(message, Nothing, pending)
     End Function
 
     Private Shared Function SaveDraftSession(chatId As Long,
-                                             draft As VelratoReceiptBatchPrintDraft,
+                                             draft As SilaReceiptBatchPrintDraft,
                                              pendingType As String,
-                                             options As IEnumerable(Of VelratoSuggestionOption)) As VelratoPendingPlanSession
+                                             options As IEnumerable(Of VelratoSuggestionOption)) As SilaPendingPlanSession
         Dim list As New List(Of VelratoSuggestionOption)
         If options IsNot Nothing Then list.AddRange(options)
 
-        Dim session As New VelratoPendingPlanSession With {
+        Dim session As New SilaPendingPlanSession With {
             .SessionId = Guid.NewGuid().ToString("N").Substring(0, 12),
             .ChatId = chatId,
             .UserText = If(draft.OriginalText, ""),
@@ -436,10 +436,10 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         Return session
     End Function
 
-    Private Shared Function LoadDraft(pending As VelratoPendingPlanSession) As VelratoReceiptBatchPrintDraft
+    Private Shared Function LoadDraft(pending As SilaPendingPlanSession) As SilaReceiptBatchPrintDraft
         If pending Is Nothing OrElse String.IsNullOrWhiteSpace(pending.PendingPlanJson) Then Return Nothing
         Try
-            Return JsonConvert.DeserializeObject(Of VelratoReceiptBatchPrintDraft)(pending.PendingPlanJson)
+            Return JsonConvert.DeserializeObject(Of SilaReceiptBatchPrintDraft)(pending.PendingPlanJson)
         Catch
             Return Nothing
         End Try
@@ -448,7 +448,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
     Private Shared Function BuildCustomPicker(sessionId As String,
                                               pendingType As String,
                                               options As IEnumerable(Of VelratoSuggestionOption),
-                                              logContext As VelratoAiLogContext) As InlineKeyboardMarkup
+                                              logContext As SilaAiLogContext) As InlineKeyboardMarkup
         Dim rows As New List(Of InlineKeyboardButton())
         If options IsNot Nothing Then
             For Each optionItem As VelratoSuggestionOption In options
@@ -464,7 +464,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         Return New InlineKeyboardMarkup(rows)
     End Function
 
-    Private Shared Sub ApplyAccountToPlan(draft As VelratoReceiptBatchPrintDraft)
+    Private Shared Sub ApplyAccountToPlan(draft As SilaReceiptBatchPrintDraft)
         If draft Is Nothing OrElse draft.Plan Is Nothing OrElse draft.AccountId <= 0 Then Return
         If draft.Plan.Entities Is Nothing Then draft.Plan.Entities = New VelratoPlanEntities()
         draft.Plan.Entities.EnsureDefaults()
@@ -478,7 +478,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         }
     End Sub
 
-    Private Shared Sub ApplyBooksToPlan(draft As VelratoReceiptBatchPrintDraft)
+    Private Shared Sub ApplyBooksToPlan(draft As SilaReceiptBatchPrintDraft)
         If draft Is Nothing OrElse draft.Plan Is Nothing Then Return
         If HasFilter(draft.Plan, "document_type") Then Return
 
@@ -494,7 +494,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         End If
     End Sub
 
-    Private Shared Sub SelectAllBooks(draft As VelratoReceiptBatchPrintDraft)
+    Private Shared Sub SelectAllBooks(draft As SilaReceiptBatchPrintDraft)
         If draft Is Nothing Then Return
         If draft.SelectedDocumentTypeIds Is Nothing Then draft.SelectedDocumentTypeIds = New List(Of Integer)()
         draft.SelectedDocumentTypeIds.Clear()
@@ -503,7 +503,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         Next
     End Sub
 
-    Private Shared Function DescribeSelectedBooks(draft As VelratoReceiptBatchPrintDraft) As String
+    Private Shared Function DescribeSelectedBooks(draft As SilaReceiptBatchPrintDraft) As String
         If draft Is Nothing Then Return T("available_books")
         Dim filteredDocumentType = VelratoSqlFilterBuilder.GetFilterValue(draft.Plan, "document_type")
         If filteredDocumentType <> "" Then Return T("book_no") & filteredDocumentType
@@ -532,9 +532,9 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
     End Function
 
     Private Shared Function ExecuteBatchPrint(chatId As Long,
-                                              draft As VelratoReceiptBatchPrintDraft,
-                                              logContext As VelratoAiLogContext,
-                                              askForLimitConfirmation As Boolean) As VelratoProcessResult
+                                              draft As SilaReceiptBatchPrintDraft,
+                                              logContext As SilaAiLogContext,
+                                              askForLimitConfirmation As Boolean) As SilaProcessResult
         Dim refusal = VelratoTelegramSecrecy.RestrictedReaderRefusal()
         If refusal IsNot Nothing Then Return refusal
         LockBatchPlan(draft, logContext)
@@ -546,8 +546,8 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         Return result
     End Function
 
-    Private Shared Sub LockBatchPlan(draft As VelratoReceiptBatchPrintDraft,
-                                     logContext As VelratoAiLogContext)
+    Private Shared Sub LockBatchPlan(draft As SilaReceiptBatchPrintDraft,
+                                     logContext As SilaAiLogContext)
         If draft Is Nothing Then Return
         If draft.Plan Is Nothing Then draft.Plan = BuildBasePlan(If(draft.OriginalText, ""))
 
@@ -562,7 +562,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         End If
     End Sub
 
-    Private Shared Function IsBatchLimitFailure(result As VelratoProcessResult) As Boolean
+    Private Shared Function IsBatchLimitFailure(result As SilaProcessResult) As Boolean
         If result Is Nothing OrElse result.Succeeded Then Return False
         Return String.Equals(If(result.ErrorMessage, ""), "receipt_detail_batch_limit", StringComparison.OrdinalIgnoreCase)
     End Function
@@ -629,9 +629,9 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         Return cleaned.Trim(" "c, ":"c, "-"c, ","c)
     End Function
 
-    Private Shared Function ApplySmartPeriodAnswer(plan As VelratoQueryPlan,
+    Private Shared Function ApplySmartPeriodAnswer(plan As SilaQueryPlan,
                                                    text As String,
-                                                   logContext As VelratoAiLogContext) As Boolean
+                                                   logContext As SilaAiLogContext) As Boolean
         If plan Is Nothing Then Return False
         Dim n = VelratoCanonicalTerms.NormalizeDigitsToWestern(VelratoCanonicalTerms.NormalizeArabic(If(text, ""))).Trim()
         If n = "" Then Return False
@@ -654,11 +654,11 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
     End Function
 
     Private Shared Function ShowPeriodParseFailure(chatId As Long,
-                                                   draft As VelratoReceiptBatchPrintDraft) As VelratoProcessResult
+                                                   draft As SilaReceiptBatchPrintDraft) As SilaProcessResult
         Return SaveAndAsk(chatId, draft, PendingPeriodMode, T("period_parse_failed"), Nothing)
     End Function
 
-    Private Shared Sub ApplyRelativeMonth(plan As VelratoQueryPlan, monthOffset As Integer)
+    Private Shared Sub ApplyRelativeMonth(plan As SilaQueryPlan, monthOffset As Integer)
         If plan Is Nothing Then Return
         Dim targetMonth = DateTime.Today.AddMonths(monthOffset)
         Dim first = New DateTime(targetMonth.Year, targetMonth.Month, 1)
@@ -670,7 +670,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         plan.DateRange.To = last.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
     End Sub
 
-    Private Shared Sub ClearPeriodFilters(plan As VelratoQueryPlan)
+    Private Shared Sub ClearPeriodFilters(plan As SilaQueryPlan)
         If plan Is Nothing Then Return
         If plan.DateRange IsNot Nothing Then
             plan.DateRange.Kind = "none"
@@ -684,9 +684,9 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         RemoveFilter(plan, "_receipt_batch_send_all")
     End Sub
 
-    Private Shared Function ApplyDateRange(plan As VelratoQueryPlan,
+    Private Shared Function ApplyDateRange(plan As SilaQueryPlan,
                                            text As String,
-                                           logContext As VelratoAiLogContext) As Boolean
+                                           logContext As SilaAiLogContext) As Boolean
         If plan Is Nothing Then Return False
         If plan.DateRange Is Nothing Then plan.DateRange = New VelratoPlanDateRange()
 
@@ -755,9 +755,9 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         Return False
     End Function
 
-    Private Shared Function ApplyReceiptNumberRange(plan As VelratoQueryPlan,
+    Private Shared Function ApplyReceiptNumberRange(plan As SilaQueryPlan,
                                                     text As String,
-                                                    Optional logContext As VelratoAiLogContext = Nothing) As Boolean
+                                                    Optional logContext As SilaAiLogContext = Nothing) As Boolean
         If plan Is Nothing Then Return False
         Dim cleaned = VelratoCanonicalTerms.NormalizeDigitsToWestern(VelratoCanonicalTerms.NormalizeArabic(If(text, "")) _
                                                            ).Trim()
@@ -782,7 +782,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         Return True
     End Function
 
-    Private Shared Sub ApplyDocumentTypeFromText(plan As VelratoQueryPlan,
+    Private Shared Sub ApplyDocumentTypeFromText(plan As SilaQueryPlan,
                                                  text As String)
         If plan Is Nothing OrElse HasFilter(plan, "document_type") Then Return
         Dim cleaned = VelratoCanonicalTerms.NormalizeDigitsToWestern(VelratoCanonicalTerms.NormalizeArabic(If(text, ""))).Trim()
@@ -795,7 +795,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         End If
     End Sub
 
-    Private Shared Function HasPeriodFilter(plan As VelratoQueryPlan) As Boolean
+    Private Shared Function HasPeriodFilter(plan As SilaQueryPlan) As Boolean
         If plan Is Nothing Then Return False
         If plan.DateRange IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(plan.DateRange.From) AndAlso Not String.IsNullOrWhiteSpace(plan.DateRange.To) Then Return True
         If VelratoSqlFilterBuilder.GetFilterValue(plan, "receipt_batch_period_confirmed") <> "" Then Return True
@@ -803,12 +803,12 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
                VelratoSqlFilterBuilder.GetFilterValue(plan, "receipt_id_to") <> ""
     End Function
 
-    Private Shared Function HasBookFilter(plan As VelratoQueryPlan) As Boolean
+    Private Shared Function HasBookFilter(plan As SilaQueryPlan) As Boolean
         Return VelratoSqlFilterBuilder.GetFilterValue(plan, "document_type") <> "" OrElse
                VelratoSqlFilterBuilder.GetFilterValue(plan, "document_types") <> ""
     End Function
 
-    Private Shared Sub ClearResolutionState(plan As VelratoQueryPlan)
+    Private Shared Sub ClearResolutionState(plan As SilaQueryPlan)
         If plan Is Nothing Then Return
         If plan.NeedsResolution IsNot Nothing Then
             plan.NeedsResolution.RemoveAll(Function(x) String.Equals(If(x, ""), PendingAccount, StringComparison.OrdinalIgnoreCase) OrElse
@@ -819,7 +819,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         plan.FollowupMode = "none"
     End Sub
 
-    Private Shared Sub SetOrAddFilter(plan As VelratoQueryPlan,
+    Private Shared Sub SetOrAddFilter(plan As SilaQueryPlan,
                                       fieldName As String,
                                       op As String,
                                       value As String)
@@ -836,12 +836,12 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         plan.Filters.Add(New VelratoPlanFilter With {.Field = fieldName, .Operator = If(op, "="), .Value = If(value, "")})
     End Sub
 
-    Private Shared Sub RemoveFilter(plan As VelratoQueryPlan, fieldName As String)
+    Private Shared Sub RemoveFilter(plan As SilaQueryPlan, fieldName As String)
         If plan Is Nothing OrElse plan.Filters Is Nothing Then Return
         plan.Filters.RemoveAll(Function(x) x IsNot Nothing AndAlso String.Equals(If(x.Field, ""), fieldName, StringComparison.OrdinalIgnoreCase))
     End Sub
 
-    Private Shared Function HasFilter(plan As VelratoQueryPlan, fieldName As String) As Boolean
+    Private Shared Function HasFilter(plan As SilaQueryPlan, fieldName As String) As Boolean
         Return VelratoSqlFilterBuilder.GetFilterValue(plan, fieldName) <> ""
     End Function
 
@@ -858,9 +858,9 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         Return ContainsAny(n, U("0627 0644 0643 0644"), U("0643 0644 0647 0627"), U(""), U("0646 0639 0645"), U("0645 0648 0627 0641 0642"), U(""))
     End Function
 
-    Private Shared Sub ConfirmSendAll(draft As VelratoReceiptBatchPrintDraft)
+    Private Shared Sub ConfirmSendAll(draft As SilaReceiptBatchPrintDraft)
         If draft Is Nothing Then Return
-        If draft.Plan Is Nothing Then draft.Plan = New VelratoQueryPlan()
+        If draft.Plan Is Nothing Then draft.Plan = New SilaQueryPlan()
         RemoveFilter(draft.Plan, "_receipt_batch_send_limit")
         SetOrAddFilter(draft.Plan, "_receipt_batch_send_all", "=", "true")
         If draft.MatchedCount > 0 Then
@@ -870,7 +870,7 @@ Public NotInheritable Class VelratoReceiptBatchPrintWizardService
         End If
     End Sub
 
-    Private Shared Function ExtractMatchedCountFromLimitMessage(result As VelratoProcessResult) As Integer
+    Private Shared Function ExtractMatchedCountFromLimitMessage(result As SilaProcessResult) As Integer
         Dim text = If(result Is Nothing, "", If(result.MessageText, ""))
         Dim match = Regex.Match(VelratoCanonicalTerms.NormalizeDigitsToWestern(text).Trim(), "\d+", RegexOptions.CultureInvariant)
         If match.Success Then Return SafeInt(match.Value)

@@ -5,7 +5,7 @@ Imports System.Globalization
 ''' استيراد إيصالات القبض والدفع (النوع 9 = دفع): سطر لكل إيصال.
 ''' </summary>
 Friend NotInheritable Class VelratoReceiptsImportProfile
-    Inherits VelratoImportProfile
+    Inherits SilaImportProfile
 
     Private ReadOnly _settings As VelratoReceiptImportSettings
 
@@ -41,26 +41,26 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
 
     Private Shared Function BuildColumnList() As IList(Of VelratoImportColumnDefinition)
         Dim list As New List(Of VelratoImportColumnDefinition)
-        list.Add(New VelratoImportColumnDefinition("DocumentDate", "التاريخ", VelratoImportColumnType.Date, False, "تاريخ الإيصال", "Date") With {.Width = 100})
-        list.Add(New VelratoImportColumnDefinition("DocumentNo", "رقم الإيصال", VelratoImportColumnType.Text, False, "رقم المستند", "Receipt No") With {.Width = 100})
+        list.Add(New VelratoImportColumnDefinition("DocumentDate", "التاريخ", SilaImportColumnType.Date, False, "تاريخ الإيصال", "Date") With {.Width = 100})
+        list.Add(New VelratoImportColumnDefinition("DocumentNo", "رقم الإيصال", SilaImportColumnType.Text, False, "رقم المستند", "Receipt No") With {.Width = 100})
         ' الحساب يُحدد برقمه أو باسمه: عمود «الحساب» وعمود «اسم الحساب»؛
         ' والحساب الرئيسي (عمود اختياري) يضبط مكان الحساب الجديد في الدليل.
-        list.Add(New VelratoImportColumnDefinition("Account", "الحساب", VelratoImportColumnType.Text, False,
+        list.Add(New VelratoImportColumnDefinition("Account", "الحساب", SilaImportColumnType.Text, False,
                                                 "العميل", "المورد", "اسم العميل", "اسم المورد", "رقم الحساب", "Customer", "Supplier", "Account") With {.Width = 220, .Lookup = "Account"})
-        list.Add(New VelratoImportColumnDefinition("AccountName", "اسم الحساب", VelratoImportColumnType.Text, False,
+        list.Add(New VelratoImportColumnDefinition("AccountName", "اسم الحساب", SilaImportColumnType.Text, False,
                                                 "Account Name") With {.Width = 180, .Lookup = "Account"})
-        list.Add(New VelratoImportColumnDefinition("Amount", "المبلغ", VelratoImportColumnType.Decimal, True, "القيمة", "Amount") With {.SummarySum = True})
-        list.Add(New VelratoImportColumnDefinition("Discount", "الخصم", VelratoImportColumnType.Decimal, False, "Discount") With {.SummarySum = True})
-        list.Add(New VelratoImportColumnDefinition("Note", "البيان", VelratoImportColumnType.Text, False, "الشرح", "ملاحظات", "Description") With {.Width = 220})
-        list.Add(New VelratoImportColumnDefinition("CashAccount", "الخزينة", VelratoImportColumnType.Text, False,
+        list.Add(New VelratoImportColumnDefinition("Amount", "المبلغ", SilaImportColumnType.Decimal, True, "القيمة", "Amount") With {.SummarySum = True})
+        list.Add(New VelratoImportColumnDefinition("Discount", "الخصم", SilaImportColumnType.Decimal, False, "Discount") With {.SummarySum = True})
+        list.Add(New VelratoImportColumnDefinition("Note", "البيان", SilaImportColumnType.Text, False, "الشرح", "ملاحظات", "Description") With {.Width = 220})
+        list.Add(New VelratoImportColumnDefinition("CashAccount", "الخزينة", SilaImportColumnType.Text, False,
                                                 "الصندوق", "المصرف", "البنك", "الخزينة/المصرف", "Cash", "Bank") With {.Width = 160, .Lookup = "CashAccount"})
-        list.Add(New VelratoImportColumnDefinition("CostCenter", "مركز التكلفة", VelratoImportColumnType.Text, False, "Cost Center", "TreeCost") With {.Lookup = "CostCenter"})
-        list.Add(New VelratoImportColumnDefinition("Project", "المشروع", VelratoImportColumnType.Text, False, "Project") With {.Lookup = "Project"})
-        list.Add(New VelratoImportColumnDefinition("ProjectItem", "بند المشروع", VelratoImportColumnType.Text, False, "البند", "Project Item") With {.Lookup = "ProjectItem"})
-        list.Add(New VelratoImportColumnDefinition("CurrName", "العملة", VelratoImportColumnType.Text, False, "Currency") With {.Width = 90, .Lookup = "Currency"})
-        list.Add(New VelratoImportColumnDefinition("CurrSarf", "سعر الصرف", VelratoImportColumnType.Decimal, False, "Rate", "Exchange Rate") With {.Width = 90})
+        list.Add(New VelratoImportColumnDefinition("CostCenter", "مركز التكلفة", SilaImportColumnType.Text, False, "Cost Center", "TreeCost") With {.Lookup = "CostCenter"})
+        list.Add(New VelratoImportColumnDefinition("Project", "المشروع", SilaImportColumnType.Text, False, "Project") With {.Lookup = "Project"})
+        list.Add(New VelratoImportColumnDefinition("ProjectItem", "بند المشروع", SilaImportColumnType.Text, False, "البند", "Project Item") With {.Lookup = "ProjectItem"})
+        list.Add(New VelratoImportColumnDefinition("CurrName", "العملة", SilaImportColumnType.Text, False, "Currency") With {.Width = 90, .Lookup = "Currency"})
+        list.Add(New VelratoImportColumnDefinition("CurrSarf", "سعر الصرف", SilaImportColumnType.Decimal, False, "Rate", "Exchange Rate") With {.Width = 90})
         ' الحساب الرئيسي: مكان تتفرع منه الحسابات الجديدة.
-        list.Add(New VelratoImportColumnDefinition("ParentAccount", "الحساب الرئيسي", VelratoImportColumnType.Text, False, "الحساب الأب", "Parent Account") With {.Width = 180, .Lookup = "ParentAccount"})
+        list.Add(New VelratoImportColumnDefinition("ParentAccount", "الحساب الرئيسي", SilaImportColumnType.Text, False, "الحساب الأب", "Parent Account") With {.Width = 180, .Lookup = "ParentAccount"})
         list.Add(VelratoImportColumnDefinition.IgnoredColumn("RowSerial", "ت.م", "م", "#", "Seq"))
         Return list
     End Function
@@ -94,7 +94,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
     ' التحقق السطري
     ' ================================================================
 
-    Public Overrides Sub ValidateRow(row As VelratoImportRow, context As VelratoImportHostContext)
+    Public Overrides Sub ValidateRow(row As SilaImportRow, context As VelratoImportHostContext)
         MyBase.ValidateRow(row, context)
 
         ' The party can be given by number, by name, or by both.
@@ -128,8 +128,8 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
     ' حل المراجع
     ' ================================================================
 
-    Public Overrides Function ResolveLookups(rows As IList(Of VelratoImportRow), context As VelratoImportHostContext) As VelratoImportLookupPreview
-        Dim preview As New VelratoImportLookupPreview()
+    Public Overrides Function ResolveLookups(rows As IList(Of SilaImportRow), context As VelratoImportHostContext) As SilaImportLookupPreview
+        Dim preview As New SilaImportLookupPreview()
 
         ' This connection has no transaction, so everything resolved here can go stale before
         ' saving. Save checks it again.
@@ -179,7 +179,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
     End Function
 
     ''' <summary>تحديد حساب الطرف (العميل/المورد) أو اقتراح إنشائه.</summary>
-    Private Function ResolveParty(row As VelratoImportRow, lookup As VelratoImportAccountLookup,
+    Private Function ResolveParty(row As SilaImportRow, lookup As VelratoImportAccountLookup,
                                   connection As SqlConnection, transaction As SqlTransaction,
                                   context As VelratoImportHostContext,
                                   parentProblems As Dictionary(Of Long, String)) As VelratoImportAccountProposal
@@ -272,7 +272,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
             .ParentID = parent.TreeID}
     End Function
 
-    Private Sub ResolveCash(row As VelratoImportRow, lookup As VelratoImportAccountLookup)
+    Private Sub ResolveCash(row As SilaImportRow, lookup As VelratoImportAccountLookup)
         ' عمود اختياري «الخزينة/المصرف»؛ وإلا الخزينة الافتراضية.
         Dim cashID As Long = _settings.DefaultCashAccountID
         ' An explicit cash column that fails to resolve does not fall back to the default cash
@@ -295,7 +295,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
         row.ResolvedIds("CashID") = cashID
     End Sub
 
-    Private Sub ResolveReferences(row As VelratoImportRow, refs As VelratoImportDocumentReferences)
+    Private Sub ResolveReferences(row As SilaImportRow, refs As VelratoImportDocumentReferences)
         ' العملة وسعر الصرف.
         Dim currencyID As Long = _settings.DefaultCurrencyID
         If row.HasValue("CurrName") Then
@@ -365,7 +365,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
     ''' Returns (debit, credit). A receipt gives (cash, party) and a payment (form 9) gives (party,
     ''' cash).
     ''' </summary>
-    Private Function DebitCredit(row As VelratoImportRow, partyID As Long) As Tuple(Of Long, Long)
+    Private Function DebitCredit(row As SilaImportRow, partyID As Long) As Tuple(Of Long, Long)
         Dim cashID = row.GetResolvedId("CashID")
         If Not PartyIsCredit Then Return Tuple.Create(partyID, cashID)
         Return Tuple.Create(cashID, partyID)
@@ -375,7 +375,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
     ''' قواعد الإيصال بعد حل المراجع: الطرف لا يكون هو الخزينة، وطبيعة الحسابين،
     ''' ومشروع لحسابات الإيرادات والمصروفات، وسقف التعامل بالرصيد المتراكم عبر الأسطر.
     ''' </summary>
-    Private Sub ApplyReceiptRules(row As VelratoImportRow, lookup As VelratoImportAccountLookup,
+    Private Sub ApplyReceiptRules(row As SilaImportRow, lookup As VelratoImportAccountLookup,
                                   connection As SqlConnection, running As Dictionary(Of Long, Decimal))
         Dim isNew = row.GetResolvedId("NewAccount") = 1
         Dim partyID = row.GetResolvedId("PartyID")
@@ -501,27 +501,27 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
     ' الحفظ
     ' ================================================================
 
-    Public Overrides Function SaveAsync(request As VelratoImportSaveRequest) As Task(Of VelratoImportSaveResult)
+    Public Overrides Function SaveAsync(request As SilaImportSaveRequest) As Task(Of SilaImportSaveResult)
         ' Save runs on a thread-pool thread, so it reports only through Progress and the returned
         ' result.
         Return Task.Run(Function() Save(request))
     End Function
 
-    Private Function Save(request As VelratoImportSaveRequest) As VelratoImportSaveResult
+    Private Function Save(request As SilaImportSaveRequest) As SilaImportSaveResult
         Dim gate = RequirePreviewConfirmation(request)
         If gate IsNot Nothing Then Return gate
 
         Dim context = request.Context
         ' Only rows that validated, with or without warnings, are saved.
         Dim toSave = request.Rows.Where(Function(r) r.Status = VelratoImportRowStatus.Valid OrElse r.Status = VelratoImportRowStatus.Warning).ToList()
-        If toSave.Count = 0 Then Return VelratoImportSaveResult.Fail("لا توجد أسطر صالحة للحفظ.")
+        If toSave.Count = 0 Then Return SilaImportSaveResult.Fail("لا توجد أسطر صالحة للحفظ.")
 
         ' مفاتيح الحسابات الجديدة كما وافق عليها المستخدم في المعاينة.
         Dim expectedNewKeys = New HashSet(Of String)(request.Preview.NewValues.Select(Function(v) v.Key), StringComparer.Ordinal)
 
-        Dim result As New VelratoImportSaveResult()
+        Dim result As New SilaImportSaveResult()
         ' The last row touched in any loop is used to prefix the error message.
-        Dim currentRow As VelratoImportRow = Nothing
+        Dim currentRow As SilaImportRow = Nothing
         Dim newReceipts As New List(Of Tuple(Of Integer, String, String, Decimal))
         Dim createdCount As Integer = 0
         Try
@@ -546,7 +546,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
                                     Dim accountInfo = accounts.ById(accountID)
                                     If accountInfo Is Nothing OrElse Not accountInfo.IsLeaf Then
                                         transaction.Rollback()
-                                        Return VelratoImportSaveResult.Fail("صف " & estimatedRow.RowNo.ToString(CultureInfo.InvariantCulture) &
+                                        Return SilaImportSaveResult.Fail("صف " & estimatedRow.RowNo.ToString(CultureInfo.InvariantCulture) &
                                             ": تغير الدليل منذ التحقق. أعد التحقق (F5) ثم احفظ.")
                                     End If
                                 End If
@@ -563,7 +563,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
                             Dim proposal = ResolveParty(workRow, accounts, connection, transaction, context, parentProblems)
                             If proposal Is Nothing OrElse Not expectedNewKeys.Contains(proposal.Key) Then
                                 transaction.Rollback()
-                                Return VelratoImportSaveResult.Fail("صف " & estimatedRow.RowNo.ToString(CultureInfo.InvariantCulture) &
+                                Return SilaImportSaveResult.Fail("صف " & estimatedRow.RowNo.ToString(CultureInfo.InvariantCulture) &
                                     ": تغير الدليل منذ التحقق. أعد التحقق (F5) ثم احفظ.")
                             End If
                             proposals.Add(proposal)
@@ -639,7 +639,7 @@ Friend NotInheritable Class VelratoReceiptsImportProfile
         Catch ex As Exception
             ' ذرية كاملة: فشل إيصال واحد يلغي ما قبله ولا يُحفظ شيء.
             Dim prefix = If(currentRow IsNot Nothing, "صف " & currentRow.RowNo.ToString(CultureInfo.InvariantCulture) & ": ", "")
-            Dim failed = VelratoImportSaveResult.Fail(prefix & ex.Message & " — لم يُحفظ أي إيصال ولا حساب.")
+            Dim failed = SilaImportSaveResult.Fail(prefix & ex.Message & " — لم يُحفظ أي إيصال ولا حساب.")
             If currentRow IsNot Nothing Then
                 failed.RowResults.Add(New VelratoImportRowResult With {.ClientKey = currentRow.ClientKey, .Status = VelratoImportRowStatus.Failed, .Message = ex.Message})
             End If

@@ -200,8 +200,8 @@ Public NotInheritable Class VelratoReferenceLocalEngine
         Dim resolution As New VelratoLocalEngineResolution()
         Try
             If token.IsCancellationRequested Then
-                resolution.Code = VelratoLocalEngineCode.Cancelled
-                resolution.Message = VelratoLocalEngineText.ForCode(VelratoLocalEngineCode.Cancelled, 0)
+                resolution.Code = SilaLocalEngineCode.Cancelled
+                resolution.Message = VelratoLocalEngineText.ForCode(SilaLocalEngineCode.Cancelled, 0)
                 Return resolution
             End If
 
@@ -214,7 +214,7 @@ Public NotInheritable Class VelratoReferenceLocalEngine
             ' The editions are newest first, so this picks the newest edition that has a tool.
             Dim installed As VelratoLocalDbInfo = editions.FirstOrDefault(Function(i) i.ToolPath <> "")
             If installed IsNot Nothing Then
-                resolution.Kind = VelratoLocalEngineKind.LocalDb
+                resolution.Kind = SilaLocalEngineKind.LocalDb
                 resolution.LocalDb = installed
                 resolution.Message = "مكوّن قاعدة البيانات المحلية مثبت على هذا الجهاز."
                 Return resolution
@@ -239,8 +239,8 @@ Public NotInheritable Class VelratoReferenceLocalEngine
                     ' Each probe may wait up to ProbeConnectTimeoutSeconds, so cancellation is
                     ' checked before every one.
                     If token.IsCancellationRequested Then
-                        resolution.Code = VelratoLocalEngineCode.Cancelled
-                        resolution.Message = VelratoLocalEngineText.ForCode(VelratoLocalEngineCode.Cancelled, 0)
+                        resolution.Code = SilaLocalEngineCode.Cancelled
+                        resolution.Message = VelratoLocalEngineText.ForCode(SilaLocalEngineCode.Cancelled, 0)
                         Return resolution
                     End If
                     Dim candidate As New VelratoLocalSqlCandidate() With {
@@ -272,18 +272,18 @@ Public NotInheritable Class VelratoReferenceLocalEngine
             ' Among the SQL servers already on this machine, only the ones that can create a
             ' database will do; a company server never counts.
             If resolution.Candidates.Where(Function(c) c.CanCreateDatabase AndAlso Not c.IsCompanyServer).ToList().Count > 0 Then
-                resolution.Kind = VelratoLocalEngineKind.ExistingInstance
+                resolution.Kind = SilaLocalEngineKind.ExistingInstance
                 resolution.Message = "مكوّن قاعدة البيانات المحلية غير مثبت، وعلى هذا الجهاز قاعدة بيانات مثبتة من قبل يمكن أن يُحفظ فيها المرجع إن اختار المدير ذلك."
                 Return resolution
             End If
             resolution.OnlyCompanyServerUsable = resolution.Candidates.Any(Function(c) c.CanCreateDatabase AndAlso c.IsCompanyServer)
-            resolution.Kind = VelratoLocalEngineKind.NeedsInstall
+            resolution.Kind = SilaLocalEngineKind.NeedsInstall
             resolution.Message = If(resolution.InstallerPublished,
                 "مكوّن قاعدة البيانات المحلية غير مثبت؛ يُثبَّت مرة واحدة بموافقة واحدة من ويندوز.",
                 "مكوّن قاعدة البيانات المحلية غير مثبت، ولا يتوفر لهذا الجهاز ما يُثبَّت. تواصل مع دعم alronor.")
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException AndAlso Not TypeOf ex Is StackOverflowException
-            resolution.Code = VelratoLocalEngineCode.Failed
-            resolution.Message = VelratoLocalEngineText.ForCode(VelratoLocalEngineCode.Failed, 0)
+            resolution.Code = SilaLocalEngineCode.Failed
+            resolution.Message = VelratoLocalEngineText.ForCode(SilaLocalEngineCode.Failed, 0)
         End Try
         Return resolution
     End Function
@@ -314,18 +314,18 @@ Public NotInheritable Class VelratoReferenceLocalEngine
     End Function
 
     Private Shared Function ToolFailure(ByVal run As LocalEngineRunResult, ByVal stage As String) As VelratoLocalEngineResult
-        Dim code As Nullable(Of VelratoLocalEngineCode) = Nothing
+        Dim code As Nullable(Of SilaLocalEngineCode) = Nothing
         ' The checks run in a fixed order: cancellation, then timeout, then start failure,
         ' then exit code. A cancelled run is reported as Cancelled even if it also timed out.
         ' Nothing is returned when the exit code is 0.
         If run.Cancelled Then
-            code = VelratoLocalEngineCode.Cancelled
+            code = SilaLocalEngineCode.Cancelled
         ElseIf run.TimedOut Then
-            code = VelratoLocalEngineCode.ToolTimeout
+            code = SilaLocalEngineCode.ToolTimeout
         ElseIf run.StartFailed Then
-            code = VelratoLocalEngineCode.ToolMissing
+            code = SilaLocalEngineCode.ToolMissing
         ElseIf run.ExitCode <> 0 Then
-            code = VelratoLocalEngineCode.ToolFailed
+            code = SilaLocalEngineCode.ToolFailed
         End If
         If code Is Nothing Then Return Nothing
         Return New VelratoLocalEngineResult() With {
@@ -336,7 +336,7 @@ Public NotInheritable Class VelratoReferenceLocalEngine
     End Function
 
     Private Shared Function Cancelled() As VelratoLocalEngineResult
-        Return New VelratoLocalEngineResult() With {.Ok = False, .Code = VelratoLocalEngineCode.Cancelled, .Message = VelratoLocalEngineText.ForCode(VelratoLocalEngineCode.Cancelled, 0)}
+        Return New VelratoLocalEngineResult() With {.Ok = False, .Code = SilaLocalEngineCode.Cancelled, .Message = VelratoLocalEngineText.ForCode(SilaLocalEngineCode.Cancelled, 0)}
     End Function
 
     Friend Shared Function ExtractPipe(ByVal text As String) As String
@@ -378,7 +378,7 @@ Public NotInheritable Class VelratoReferenceLocalEngine
         ' ToolMissing means editions are registered but no SqlLocalDB.exe was found.
         ' NotInstalled means no edition is registered at all. Stop and remove treat
         ' NotInstalled as nothing to do.
-        Dim code As VelratoLocalEngineCode = If(editions.Any(), VelratoLocalEngineCode.ToolMissing, VelratoLocalEngineCode.NotInstalled)
+        Dim code As SilaLocalEngineCode = If(editions.Any(), SilaLocalEngineCode.ToolMissing, SilaLocalEngineCode.NotInstalled)
         Return New VelratoLocalEngineResult() With {.Ok = False, .Code = code, .Message = VelratoLocalEngineText.ForCode(code, 0)}
     End Function
 
@@ -388,13 +388,13 @@ Public NotInheritable Class VelratoReferenceLocalEngine
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException AndAlso Not TypeOf ex Is StackOverflowException
             Return New VelratoLocalEngineInstanceResult() With {
                 .Ok = False,
-                .Code = VelratoLocalEngineCode.Failed,
-                .Message = VelratoLocalEngineText.ForCode(VelratoLocalEngineCode.Failed, 0),
+                .Code = SilaLocalEngineCode.Failed,
+                .Message = VelratoLocalEngineText.ForCode(SilaLocalEngineCode.Failed, 0),
                 .Detail = ex.GetType().Name}
         End Try
     End Function
 
-    Private Shared Function Fail(ByVal code As VelratoLocalEngineCode, ByVal detail As String) As VelratoLocalEngineInstanceResult
+    Private Shared Function Fail(ByVal code As SilaLocalEngineCode, ByVal detail As String) As VelratoLocalEngineInstanceResult
         Return New VelratoLocalEngineInstanceResult() With {
             .Ok = False,
             .Code = code,
@@ -411,7 +411,7 @@ Public NotInheritable Class VelratoReferenceLocalEngine
     End Function
 
     Private Shared Function EnsureInner(ByVal seams As VelratoLocalEngineSeams, ByVal token As Threading.CancellationToken) As VelratoLocalEngineInstanceResult
-        If token.IsCancellationRequested Then Return Fail(VelratoLocalEngineCode.Cancelled, "")
+        If token.IsCancellationRequested Then Return Fail(SilaLocalEngineCode.Cancelled, "")
         Dim info As VelratoLocalDbInfo = Nothing
         Dim findFailure As VelratoLocalEngineResult = FindTool(seams, info)
         If findFailure IsNot Nothing Then Return FromFailure(findFailure)
@@ -423,13 +423,13 @@ Public NotInheritable Class VelratoReferenceLocalEngine
         If listFailure IsNot Nothing Then Return FromFailure(listFailure)
 
         If Not names.Contains(name) Then
-            If token.IsCancellationRequested Then Return Fail(VelratoLocalEngineCode.Cancelled, "")
+            If token.IsCancellationRequested Then Return Fail(SilaLocalEngineCode.Cancelled, "")
             ' First time: create Velrato's own instance on the installed version.
             Dim createFailure As VelratoLocalEngineResult = ToolFailure(seams.Runner.Run(tool, "create " & Quote(name) & " " & info.Version, timeout, token), "create")
             If createFailure IsNot Nothing Then Return FromFailure(createFailure)
         End If
 
-        If token.IsCancellationRequested Then Return Fail(VelratoLocalEngineCode.Cancelled, "")
+        If token.IsCancellationRequested Then Return Fail(SilaLocalEngineCode.Cancelled, "")
         ' Start (idempotent, also when it is already running).
         Dim start As LocalEngineRunResult = seams.Runner.Run(tool, "start " & Quote(name), timeout, token)
         Dim startFailure As VelratoLocalEngineResult = ToolFailure(start, "start")
@@ -444,7 +444,7 @@ Public NotInheritable Class VelratoReferenceLocalEngine
             pipe = PipeOfInstance(seams, tool, name, token, infoFailure)
             If infoFailure IsNot Nothing Then Return FromFailure(infoFailure)
         End If
-        If pipe = "" Then Return Fail(VelratoLocalEngineCode.NotStarted, "no pipe after start; tool said: " & Left(If(start.StdOut, "").Trim(), 200))
+        If pipe = "" Then Return Fail(SilaLocalEngineCode.NotStarted, "no pipe after start; tool said: " & Left(If(start.StdOut, "").Trim(), 200))
 
         ' First the (localdb) form; if that fails, start again and connect through the pipe.
         Dim extra As String = ";Integrated Security=True;Connect Timeout=" & seams.Options.ConnectTimeoutSeconds.ToString(
@@ -453,7 +453,7 @@ Public NotInheritable Class VelratoReferenceLocalEngine
         Dim fellBackToRuntime As Boolean = False
         Dim userCancelled As Boolean = False
         Dim connection As LocalEngineSqlResult = TryConnect(seams, connectionString, seams.Options.ConnectAttempts, token, fellBackToRuntime, userCancelled)
-        If userCancelled Then Return Fail(VelratoLocalEngineCode.Cancelled, "")
+        If userCancelled Then Return Fail(SilaLocalEngineCode.Cancelled, "")
         Dim via As String = "localdb"
         ' Reaching this branch means the (localdb) form failed or reported the runtime
         ' missing. The instance is started again and its current pipe read, because a pipe
@@ -470,26 +470,26 @@ Public NotInheritable Class VelratoReferenceLocalEngine
             End If
             ' The instance started, but neither the start output nor info gave a pipe, so it
             ' cannot be reached by either form.
-            If restartPipe = "" Then Return Fail(VelratoLocalEngineCode.ConnectFailed, "no pipe name; localdb form: " & If(connection Is Nothing, "", connection.Message))
+            If restartPipe = "" Then Return Fail(SilaLocalEngineCode.ConnectFailed, "no pipe name; localdb form: " & If(connection Is Nothing, "", connection.Message))
             pipe = restartPipe
             connectionString = "Data Source=" & pipe & extra
             Dim retryFellBack As Boolean = False
             ' Attempts through the pipe are half the configured count, but at least 2. For
             ' example, 5 gives 2, 6 gives 3, and 1 gives 2.
             connection = TryConnect(seams, connectionString, Math.Max(2, seams.Options.ConnectAttempts \ 2), token, retryFellBack, userCancelled)
-            If userCancelled Then Return Fail(VelratoLocalEngineCode.Cancelled, "")
+            If userCancelled Then Return Fail(SilaLocalEngineCode.Cancelled, "")
             via = "pipe"
         End If
-        If connection Is Nothing OrElse Not connection.Connected Then Return Fail(VelratoLocalEngineCode.ConnectFailed, "connect: " & If(connection Is Nothing, "", connection.Message))
+        If connection Is Nothing OrElse Not connection.Connected Then Return Fail(SilaLocalEngineCode.ConnectFailed, "connect: " & If(connection Is Nothing, "", connection.Message))
         ' VerifyQuery returns 1 only on a LocalDB server. Any other answer, including a
         ' different server reached through the pipe, is reported as VerifyFailed rather than
         ' Ok.
-        If connection.Value.Trim() <> "1" Then Return Fail(VelratoLocalEngineCode.VerifyFailed, "IsLocalDB=" & connection.Value)
+        If connection.Value.Trim() <> "1" Then Return Fail(SilaLocalEngineCode.VerifyFailed, "IsLocalDB=" & connection.Value)
 
         Return New VelratoLocalEngineInstanceResult() With {
             .Ok = True,
-            .Code = VelratoLocalEngineCode.Ok,
-            .Message = VelratoLocalEngineText.ForCode(VelratoLocalEngineCode.Ok, 0),
+            .Code = SilaLocalEngineCode.Ok,
+            .Message = VelratoLocalEngineText.ForCode(SilaLocalEngineCode.Ok, 0),
             .ConnectionString = connectionString,
             .Via = via,
             .PipeName = pipe,
@@ -534,7 +534,7 @@ Public NotInheritable Class VelratoReferenceLocalEngine
 #Region " Stop "
 
     Private Shared Function OkResult(ByVal message As String) As VelratoLocalEngineResult
-        Return New VelratoLocalEngineResult() With {.Ok = True, .Code = VelratoLocalEngineCode.Ok, .Message = message}
+        Return New VelratoLocalEngineResult() With {.Ok = True, .Code = SilaLocalEngineCode.Ok, .Message = message}
     End Function
 
     Friend Shared Function StopCore(ByVal seams As VelratoLocalEngineSeams, ByVal token As Threading.CancellationToken) As VelratoLocalEngineResult
@@ -544,7 +544,7 @@ Public NotInheritable Class VelratoReferenceLocalEngine
             If findFailure IsNot Nothing Then
                 ' With no LocalDB installed there is nothing to stop, so this is success. A
                 ' registered edition without its tool is still an error.
-                If findFailure.Code = VelratoLocalEngineCode.NotInstalled Then Return OkResult(VelratoLocalEngineText.ForCode(VelratoLocalEngineCode.Ok, 0))
+                If findFailure.Code = SilaLocalEngineCode.NotInstalled Then Return OkResult(VelratoLocalEngineText.ForCode(SilaLocalEngineCode.Ok, 0))
                 Return findFailure
             End If
             If token.IsCancellationRequested Then Return Cancelled()
@@ -554,7 +554,7 @@ Public NotInheritable Class VelratoReferenceLocalEngine
             Dim listFailure As VelratoLocalEngineResult = ListNames(seams, localInfo.ToolPath, token, names)
             If listFailure IsNot Nothing Then Return listFailure
             ' An instance that was never created counts as stopped.
-            If Not names.Contains(name) Then Return OkResult(VelratoLocalEngineText.ForCode(VelratoLocalEngineCode.Ok, 0))
+            If Not names.Contains(name) Then Return OkResult(VelratoLocalEngineText.ForCode(SilaLocalEngineCode.Ok, 0))
 
             Dim stopFailure As VelratoLocalEngineResult = ToolFailure(seams.Runner.Run(localInfo.ToolPath, "stop " & Quote(name), seams.Options.ToolTimeoutMilliseconds, token), "stop")
             If stopFailure IsNot Nothing Then Return stopFailure
@@ -563,11 +563,11 @@ Public NotInheritable Class VelratoReferenceLocalEngine
             Dim pipe As String = PipeOfInstance(seams, localInfo.ToolPath, name, token, infoFailure)
             If infoFailure IsNot Nothing Then Return infoFailure
             If pipe <> "" Then
-                Return New VelratoLocalEngineResult() With {.Ok = False, .Code = VelratoLocalEngineCode.ToolFailed, .Message = VelratoLocalEngineText.ForCode(VelratoLocalEngineCode.ToolFailed, 0), .Detail = "still running after stop"}
+                Return New VelratoLocalEngineResult() With {.Ok = False, .Code = SilaLocalEngineCode.ToolFailed, .Message = VelratoLocalEngineText.ForCode(SilaLocalEngineCode.ToolFailed, 0), .Detail = "still running after stop"}
             End If
             Return OkResult("أُوقف مكوّن قاعدة البيانات المحلية.")
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException AndAlso Not TypeOf ex Is StackOverflowException
-            Return New VelratoLocalEngineResult() With {.Ok = False, .Code = VelratoLocalEngineCode.Failed, .Message = VelratoLocalEngineText.ForCode(VelratoLocalEngineCode.Failed, 0), .Detail = ex.GetType().Name}
+            Return New VelratoLocalEngineResult() With {.Ok = False, .Code = SilaLocalEngineCode.Failed, .Message = VelratoLocalEngineText.ForCode(SilaLocalEngineCode.Failed, 0), .Detail = ex.GetType().Name}
         End Try
     End Function
 #End Region
@@ -579,7 +579,7 @@ Public NotInheritable Class VelratoReferenceLocalEngine
         ' Guard: no argument but the protected name reaches the delete. A caller that
         ' expects another name is refused.
         If Not String.Equals(expectedName, name, StringComparison.Ordinal) Then
-            Return New VelratoLocalEngineResult() With {.Ok = False, .Code = VelratoLocalEngineCode.RefusedName, .Message = VelratoLocalEngineText.ForCode(VelratoLocalEngineCode.RefusedName, 0), .Detail = "refused name"}
+            Return New VelratoLocalEngineResult() With {.Ok = False, .Code = SilaLocalEngineCode.RefusedName, .Message = VelratoLocalEngineText.ForCode(SilaLocalEngineCode.RefusedName, 0), .Detail = "refused name"}
         End If
 
         Try
@@ -587,7 +587,7 @@ Public NotInheritable Class VelratoReferenceLocalEngine
             Dim findFailure As VelratoLocalEngineResult = FindTool(seams, localInfo)
             ' NotInstalled does not end the removal. localInfo stays Nothing, the tool steps
             ' are skipped, and the folder cleanup still runs.
-            If findFailure IsNot Nothing AndAlso findFailure.Code <> VelratoLocalEngineCode.NotInstalled Then Return findFailure
+            If findFailure IsNot Nothing AndAlso findFailure.Code <> SilaLocalEngineCode.NotInstalled Then Return findFailure
 
             If localInfo IsNot Nothing Then
                 Dim tool As String = localInfo.ToolPath
@@ -621,7 +621,7 @@ Public NotInheritable Class VelratoReferenceLocalEngine
                         listFailure = ListNames(seams, tool, token, names)
                         If listFailure IsNot Nothing Then Return listFailure
                         If names.Contains(name) Then
-                            Return New VelratoLocalEngineResult() With {.Ok = False, .Code = VelratoLocalEngineCode.ToolFailed, .Message = VelratoLocalEngineText.ForCode(VelratoLocalEngineCode.ToolFailed, deleteRun.ExitCode), .Detail = "delete exit=" & deleteRun.ExitCode.ToString(Globalization.CultureInfo.InvariantCulture) & " instance still listed"}
+                            Return New VelratoLocalEngineResult() With {.Ok = False, .Code = SilaLocalEngineCode.ToolFailed, .Message = VelratoLocalEngineText.ForCode(SilaLocalEngineCode.ToolFailed, deleteRun.ExitCode), .Detail = "delete exit=" & deleteRun.ExitCode.ToString(Globalization.CultureInfo.InvariantCulture) & " instance still listed"}
                         End If
                     End If
                 End If
@@ -636,7 +636,7 @@ Public NotInheritable Class VelratoReferenceLocalEngine
 
             Return OkResult("حُذف مرجع alronor من مكوّن قاعدة البيانات المحلية، ولم يُمس غيره.")
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException AndAlso Not TypeOf ex Is StackOverflowException
-            Return New VelratoLocalEngineResult() With {.Ok = False, .Code = VelratoLocalEngineCode.Failed, .Message = VelratoLocalEngineText.ForCode(VelratoLocalEngineCode.Failed, 0), .Detail = ex.GetType().Name}
+            Return New VelratoLocalEngineResult() With {.Ok = False, .Code = SilaLocalEngineCode.Failed, .Message = VelratoLocalEngineText.ForCode(SilaLocalEngineCode.Failed, 0), .Detail = ex.GetType().Name}
         End Try
     End Function
 

@@ -169,65 +169,65 @@ Public NotInheritable Class VelratoReferenceLocalEngineInstaller
         End Try
     End Function
 
-    Friend Shared Function TextFor(code As VelratoLocalEngineInstallCode, Optional exitCode As Integer = 0) As String
+    Friend Shared Function TextFor(code As SilaLocalEngineInstallCode, Optional exitCode As Integer = 0) As String
         Select Case code
-            Case VelratoLocalEngineInstallCode.Installed
+            Case SilaLocalEngineInstallCode.Installed
                 Return "ثُبّت مكوّن قاعدة البيانات المحلية بنجاح."
-            Case VelratoLocalEngineInstallCode.InstalledRebootRequired
+            Case SilaLocalEngineInstallCode.InstalledRebootRequired
                 Return "ثُبّت مكوّن قاعدة البيانات المحلية. أعد تشغيل الجهاز عند أول فرصة؛ لم يُعَد تشغيله تلقائيًا."
-            Case VelratoLocalEngineInstallCode.AlreadyInstalled
+            Case SilaLocalEngineInstallCode.AlreadyInstalled
                 Return "مكوّن قاعدة البيانات المحلية مثبت على هذا الجهاز من قبل."
-            Case VelratoLocalEngineInstallCode.NotPublished
+            Case SilaLocalEngineInstallCode.NotPublished
                 Return "مكوّن قاعدة البيانات المحلية غير متوفر لهذا الجهاز في هذه النسخة من سيلا. تواصل مع دعم سيلا."
-            Case VelratoLocalEngineInstallCode.DescriptorInvalid
+            Case SilaLocalEngineInstallCode.DescriptorInvalid
                 Return "معلومات تنزيل مكوّن قاعدة البيانات المحلية غير صالحة، فلم يُنزَّل شيء. تواصل مع دعم سيلا."
-            Case VelratoLocalEngineInstallCode.InsecureUrl
+            Case SilaLocalEngineInstallCode.InsecureUrl
                 Return "رابط تنزيل مكوّن قاعدة البيانات المحلية غير آمن، فلم يُنزَّل شيء. تواصل مع دعم سيلا."
-            Case VelratoLocalEngineInstallCode.HostNotTrusted
+            Case SilaLocalEngineInstallCode.HostNotTrusted
                 Return "رابط تنزيل مكوّن قاعدة البيانات المحلية ليس من موقع موثوق، فلم يُنزَّل شيء. تواصل مع دعم سيلا."
-            Case VelratoLocalEngineInstallCode.OsNotSupported
+            Case SilaLocalEngineInstallCode.OsNotSupported
                 Return "نسخة ويندوز على هذا الجهاز لا تدعم مكوّن قاعدة البيانات المحلية. استعمل قاعدة بيانات مثبتة على الجهاز أو جهازًا أحدث."
-            Case VelratoLocalEngineInstallCode.Offline
+            Case SilaLocalEngineInstallCode.Offline
                 Return "لا يوجد إنترنت. ليضع الفني ملف SqlLocalDB.msi بجانب البرنامج، ثم أعد المحاولة."
-            Case VelratoLocalEngineInstallCode.DownloadFailed
+            Case SilaLocalEngineInstallCode.DownloadFailed
                 Return "تعذر تنزيل مكوّن قاعدة البيانات المحلية الآن. أعد المحاولة عند استقرار الإنترنت؛ يكمل التنزيل من حيث توقف."
-            Case VelratoLocalEngineInstallCode.TooLarge
+            Case SilaLocalEngineInstallCode.TooLarge
                 Return "ملف مكوّن قاعدة البيانات المحلية أكبر من المسموح، فلم يُستعمل."
-            Case VelratoLocalEngineInstallCode.SizeMismatch
+            Case SilaLocalEngineInstallCode.SizeMismatch
                 Return "حجم ملف مكوّن قاعدة البيانات المحلية غير المعلن، فحُذف ولم يُشغَّل."
-            Case VelratoLocalEngineInstallCode.HashMismatch
+            Case SilaLocalEngineInstallCode.HashMismatch
                 Return "ملف مكوّن قاعدة البيانات المحلية لا يطابق المعلن، فحُذف ولم يُشغَّل."
-            Case VelratoLocalEngineInstallCode.SignatureInvalid
+            Case SilaLocalEngineInstallCode.SignatureInvalid
                 Return "توقيع ملف مكوّن قاعدة البيانات المحلية غير صالح، فحُذف ولم يُشغَّل."
-            Case VelratoLocalEngineInstallCode.SignerNotMicrosoft
+            Case SilaLocalEngineInstallCode.SignerNotMicrosoft
                 Return "ملف مكوّن قاعدة البيانات المحلية غير موقّع من مايكروسوفت، فحُذف ولم يُشغَّل."
-            Case VelratoLocalEngineInstallCode.NotLocalDbPackage
+            Case SilaLocalEngineInstallCode.NotLocalDbPackage
                 Return "الملف ليس مكوّن قاعدة البيانات المحلية المطلوب، فحُذف ولم يُشغَّل."
-            Case VelratoLocalEngineInstallCode.ConsentDeclined
+            Case SilaLocalEngineInstallCode.ConsentDeclined
                 Return "لم تُمنح موافقة ويندوز الآن، فلم يُثبَّت شيء. اضغط الزر مرة أخرى حين تكون جاهزًا."
-            Case VelratoLocalEngineInstallCode.InstallBusy
+            Case SilaLocalEngineInstallCode.InstallBusy
                 Return "هناك تثبيت آخر قيد العمل على الجهاز. انتظر انتهاءه ثم أعد المحاولة."
-            Case VelratoLocalEngineInstallCode.InstallFailed
+            Case SilaLocalEngineInstallCode.InstallFailed
                 Return "لم يكتمل تثبيت مكوّن قاعدة البيانات المحلية (الرمز " & exitCode.ToString(CultureInfo.InvariantCulture) & "). أعد المحاولة، وإن تكرر ذلك تواصل مع دعم سيلا."
-            Case VelratoLocalEngineInstallCode.InstallTimeout
+            Case SilaLocalEngineInstallCode.InstallTimeout
                 Return "استغرق تثبيت مكوّن قاعدة البيانات المحلية وقتًا طويلًا. انتظر قليلًا ثم اضغط الزر مرة أخرى."
-            Case VelratoLocalEngineInstallCode.Cancelled
+            Case SilaLocalEngineInstallCode.Cancelled
                 Return "أُلغيت العملية؛ لم يتغير شيء."
-            Case VelratoLocalEngineInstallCode.InstalledNotReady
+            Case SilaLocalEngineInstallCode.InstalledNotReady
                 Return "اكتمل التثبيت لكن مكوّن قاعدة البيانات المحلية لم يصبح جاهزًا بعد. أعد تشغيل الجهاز ثم اضغط الزر."
             Case Else
                 Return "حدث خطأ غير متوقع أثناء تجهيز مكوّن قاعدة البيانات المحلية؛ لم يُشغَّل شيء."
         End Select
     End Function
 
-    Private Shared Function Result(code As VelratoLocalEngineInstallCode, Optional detail As String = "", Optional exitCode As Integer = 0) As VelratoLocalEngineInstallResult
+    Private Shared Function Result(code As SilaLocalEngineInstallCode, Optional detail As String = "", Optional exitCode As Integer = 0) As VelratoLocalEngineInstallResult
         ' Ok is true only for these three codes. Calm marks outcomes the user chose, which are not
         ' errors.
-        Dim succeeded As Boolean = code = VelratoLocalEngineInstallCode.Installed OrElse code = VelratoLocalEngineInstallCode.InstalledRebootRequired OrElse code = VelratoLocalEngineInstallCode.AlreadyInstalled
+        Dim succeeded As Boolean = code = SilaLocalEngineInstallCode.Installed OrElse code = SilaLocalEngineInstallCode.InstalledRebootRequired OrElse code = SilaLocalEngineInstallCode.AlreadyInstalled
         Return New VelratoLocalEngineInstallResult() With {
             .Ok = succeeded, .Code = code, .Message = TextFor(code, exitCode), .Detail = detail, .ExitCode = exitCode,
-            .RebootRequired = code = VelratoLocalEngineInstallCode.InstalledRebootRequired,
-            .Calm = code = VelratoLocalEngineInstallCode.ConsentDeclined OrElse code = VelratoLocalEngineInstallCode.Cancelled}
+            .RebootRequired = code = SilaLocalEngineInstallCode.InstalledRebootRequired,
+            .Calm = code = SilaLocalEngineInstallCode.ConsentDeclined OrElse code = SilaLocalEngineInstallCode.Cancelled}
     End Function
 
 #End Region
@@ -244,11 +244,11 @@ Public NotInheritable Class VelratoReferenceLocalEngineInstaller
         Catch cancel As OperationCanceledException
             ' Cancellation thrown from any step, including the download or runner, maps to the
             ' calm Cancelled result.
-            Return Result(VelratoLocalEngineInstallCode.Cancelled, "", 0)
+            Return Result(SilaLocalEngineInstallCode.Cancelled, "", 0)
         Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException AndAlso Not TypeOf ex Is StackOverflowException
             ' Only the exception type name is kept as detail; the message for Failed is the
             ' generic one from Case Else.
-            Return Result(VelratoLocalEngineInstallCode.Failed, ex.GetType().Name, 0)
+            Return Result(SilaLocalEngineInstallCode.Failed, ex.GetType().Name, 0)
         End Try
     End Function
 
@@ -258,11 +258,11 @@ Public NotInheritable Class VelratoReferenceLocalEngineInstaller
         outcome.Resolution = VelratoReferenceLocalEngine.ResolveCore(seams, "", token)
         ' A reported install that still does not resolve to LocalDB is turned into
         ' InstalledNotReady and Ok=False. AlreadyInstalled is left unchanged.
-        If outcome.Resolution.Kind <> VelratoLocalEngineKind.LocalDb Then
-            If outcome.Code = VelratoLocalEngineInstallCode.Installed OrElse outcome.Code = VelratoLocalEngineInstallCode.InstalledRebootRequired Then
+        If outcome.Resolution.Kind <> SilaLocalEngineKind.LocalDb Then
+            If outcome.Code = SilaLocalEngineInstallCode.Installed OrElse outcome.Code = SilaLocalEngineInstallCode.InstalledRebootRequired Then
                 outcome.Ok = False
-                outcome.Code = VelratoLocalEngineInstallCode.InstalledNotReady
-                outcome.Message = TextFor(VelratoLocalEngineInstallCode.InstalledNotReady)
+                outcome.Code = SilaLocalEngineInstallCode.InstalledNotReady
+                outcome.Message = TextFor(SilaLocalEngineInstallCode.InstalledNotReady)
             End If
             Return outcome
         End If
@@ -274,12 +274,12 @@ Public NotInheritable Class VelratoReferenceLocalEngineInstaller
     Private Shared Function InstallInner(seams As VelratoLocalEngineSeams, report As Action(Of String),
                                          technicianFile As String, token As CancellationToken) As VelratoLocalEngineInstallResult
         If token.IsCancellationRequested Then
-            Return Result(VelratoLocalEngineInstallCode.Cancelled, "", 0)
+            Return Result(SilaLocalEngineInstallCode.Cancelled, "", 0)
         End If
         ' An existing working engine short-circuits everything: no descriptor, download or consent
         ' prompt.
-        If VelratoReferenceLocalEngine.ResolveCore(seams, "", token).Kind = VelratoLocalEngineKind.LocalDb Then
-            Return Finish(seams, report, Result(VelratoLocalEngineInstallCode.AlreadyInstalled, "", 0), token)
+        If VelratoReferenceLocalEngine.ResolveCore(seams, "", token).Kind = SilaLocalEngineKind.LocalDb Then
+            Return Finish(seams, report, Result(SilaLocalEngineInstallCode.AlreadyInstalled, "", 0), token)
         End If
 
         report("يقرأ معلومات تنزيل مكوّن قاعدة البيانات المحلية…")
@@ -302,16 +302,16 @@ Public NotInheritable Class VelratoReferenceLocalEngineInstaller
         ' and embedded text are the only sources.
         Dim descriptor = LoadDescriptor(seams, allowNetwork:=(technicianFile = ""), offline:=False, besideText:=beside, token:=token)
         If token.IsCancellationRequested Then
-            Return Result(VelratoLocalEngineInstallCode.Cancelled, "", 0)
+            Return Result(SilaLocalEngineInstallCode.Cancelled, "", 0)
         End If
         If descriptor.Packages.Count = 0 Then
             ' A descriptor that had text but no package reports its own RejectCode. No text at all
             ' means nothing is published.
-            Return Result(If(descriptor.HadText, descriptor.RejectCode, VelratoLocalEngineInstallCode.NotPublished), "no usable package", 0)
+            Return Result(If(descriptor.HadText, descriptor.RejectCode, SilaLocalEngineInstallCode.NotPublished), "no usable package", 0)
         End If
         Dim package As VelratoLocalDbPackage = SelectPackage(descriptor, seams.Host.WindowsVersion(), seams.Host.Is64BitOs)
         If package Is Nothing Then
-            Return Result(VelratoLocalEngineInstallCode.OsNotSupported, "windows " & seams.Host.WindowsVersion().ToString(), 0)
+            Return Result(SilaLocalEngineInstallCode.OsNotSupported, "windows " & seams.Host.WindowsVersion().ToString(), 0)
         End If
 
         ' The folder is keyed by the package hash. A file kept from an earlier run is reused only
@@ -344,7 +344,7 @@ Public NotInheritable Class VelratoReferenceLocalEngineInstaller
             ' This is the last point where cancelling leaves nothing changed; after this the
             ' elevated install starts.
             If token.IsCancellationRequested Then
-                Return Result(VelratoLocalEngineInstallCode.Cancelled, "", 0)
+                Return Result(SilaLocalEngineInstallCode.Cancelled, "", 0)
             End If
 
             report("يثبّت مكوّن قاعدة البيانات المحلية (يطلب ويندوز موافقتك مرة واحدة)…")
@@ -362,7 +362,7 @@ Public NotInheritable Class VelratoReferenceLocalEngineInstaller
             Dim installResult As VelratoLocalEngineInstallResult = MapRun(run, logPath)
             ' After a successful install the package is no longer needed, so it is deleted along
             ' with its folder if empty.
-            If installResult.Code = VelratoLocalEngineInstallCode.Installed OrElse installResult.Code = VelratoLocalEngineInstallCode.InstalledRebootRequired Then
+            If installResult.Code = SilaLocalEngineInstallCode.Installed OrElse installResult.Code = SilaLocalEngineInstallCode.InstalledRebootRequired Then
                 locked.Dispose()
                 locked = Nothing
                 DeleteQuietly(finalPath)
@@ -371,7 +371,7 @@ Public NotInheritable Class VelratoReferenceLocalEngineInstaller
             End If
             ' For AlreadyInstalled the verified file is kept; the Finally block only closes the
             ' handle.
-            If installResult.Code = VelratoLocalEngineInstallCode.AlreadyInstalled Then
+            If installResult.Code = SilaLocalEngineInstallCode.AlreadyInstalled Then
                 Return Finish(seams, report, installResult, token)
             End If
             ' On other failures the verified file stays in its hash folder, and a retry reuses it
@@ -409,37 +409,37 @@ Public NotInheritable Class VelratoReferenceLocalEngineInstaller
         ' Flags from the runner take precedence over the exit code, which is read only when the
         ' process ran to the end.
         If run.ConsentDeclined Then
-            outcome = Result(VelratoLocalEngineInstallCode.ConsentDeclined, "consent declined", 0)
+            outcome = Result(SilaLocalEngineInstallCode.ConsentDeclined, "consent declined", 0)
         ElseIf run.Cancelled Then
-            outcome = Result(VelratoLocalEngineInstallCode.Cancelled, "", 0)
+            outcome = Result(SilaLocalEngineInstallCode.Cancelled, "", 0)
         ElseIf run.TimedOut Then
-            outcome = Result(VelratoLocalEngineInstallCode.InstallTimeout, "", 0)
+            outcome = Result(SilaLocalEngineInstallCode.InstallTimeout, "", 0)
         ElseIf run.StartFailed Then
             ' -1 is shown as the code in the message when msiexec never started.
-            outcome = Result(VelratoLocalEngineInstallCode.InstallFailed, "msiexec did not start: " & run.Message, -1)
+            outcome = Result(SilaLocalEngineInstallCode.InstallFailed, "msiexec did not start: " & run.Message, -1)
         Else
             ' Windows Installer codes: 3010 and 1641 count as success needing a reboot. 1223 and
             ' 1602 are the user declining. 1638 means a version is already installed, and 1618
             ' means another install is running.
             Select Case run.ExitCode
                 Case 0
-                    outcome = Result(VelratoLocalEngineInstallCode.Installed, "", 0)
+                    outcome = Result(SilaLocalEngineInstallCode.Installed, "", 0)
                 Case 1641, 3010
-                    outcome = Result(VelratoLocalEngineInstallCode.InstalledRebootRequired, "", run.ExitCode)
+                    outcome = Result(SilaLocalEngineInstallCode.InstalledRebootRequired, "", run.ExitCode)
                 Case 1223, 1602
-                    outcome = Result(VelratoLocalEngineInstallCode.ConsentDeclined, "exit " & run.ExitCode.ToString(CultureInfo.InvariantCulture), run.ExitCode)
+                    outcome = Result(SilaLocalEngineInstallCode.ConsentDeclined, "exit " & run.ExitCode.ToString(CultureInfo.InvariantCulture), run.ExitCode)
                 Case 1638
-                    outcome = Result(VelratoLocalEngineInstallCode.AlreadyInstalled, "exit 1638", run.ExitCode)
+                    outcome = Result(SilaLocalEngineInstallCode.AlreadyInstalled, "exit 1638", run.ExitCode)
                 Case 1618
-                    outcome = Result(VelratoLocalEngineInstallCode.InstallBusy, "exit 1618", run.ExitCode)
+                    outcome = Result(SilaLocalEngineInstallCode.InstallBusy, "exit 1618", run.ExitCode)
                 Case Else
-                    outcome = Result(VelratoLocalEngineInstallCode.InstallFailed, "exit " & run.ExitCode.ToString(CultureInfo.InvariantCulture), run.ExitCode)
+                    outcome = Result(SilaLocalEngineInstallCode.InstallFailed, "exit " & run.ExitCode.ToString(CultureInfo.InvariantCulture), run.ExitCode)
             End Select
         End If
         outcome.LogPath = logPath
         ' Only plain install failures append the log path to the user message; every result
         ' carries it in LogPath.
-        If outcome.Code = VelratoLocalEngineInstallCode.InstallFailed Then
+        If outcome.Code = SilaLocalEngineInstallCode.InstallFailed Then
             outcome.Message &= " سجل التثبيت: " & logPath
         End If
         Return outcome
@@ -484,7 +484,7 @@ Public NotInheritable Class VelratoReferenceLocalEngineInstaller
             ' Always at least one attempt, even when the option is zero or negative.
             For attempt As Integer = 1 To Math.Max(1, seams.Options.DownloadAttempts)
                 If token.IsCancellationRequested Then
-                    failure = Result(VelratoLocalEngineInstallCode.Cancelled, "", 0)
+                    failure = Result(SilaLocalEngineInstallCode.Cancelled, "", 0)
                     Return Nothing
                 End If
                 report("ينزّل مكوّن قاعدة البيانات المحلية من مايكروسوفت…")
@@ -513,26 +513,26 @@ Public NotInheritable Class VelratoReferenceLocalEngineInstaller
             If Not done Then
                 Select Case lastStatus
                     Case LocalEngineDownloadStatus.Cancelled
-                        failure = Result(VelratoLocalEngineInstallCode.Cancelled, "", 0)
+                        failure = Result(SilaLocalEngineInstallCode.Cancelled, "", 0)
                     Case LocalEngineDownloadStatus.HostNotTrusted
                         ' The partial file is deleted only here and after TooLarge. On other
                         ' failures it stays in place for the next attempt.
                         DeleteQuietly(partPath)
-                        failure = Result(VelratoLocalEngineInstallCode.HostNotTrusted, "", 0)
+                        failure = Result(SilaLocalEngineInstallCode.HostNotTrusted, "", 0)
                     Case LocalEngineDownloadStatus.TooLarge
                         DeleteQuietly(partPath)
-                        failure = Result(VelratoLocalEngineInstallCode.TooLarge, "", 0)
+                        failure = Result(SilaLocalEngineInstallCode.TooLarge, "", 0)
                     Case LocalEngineDownloadStatus.Offline
                         ' With no network, the first SqlLocalDB*.msi beside the program is taken
                         ' and handled exactly like a technician's file below.
                         Dim preserved As String = seams.Host.ListFiles(seams.Host.ProgramBaseDirectory, "SqlLocalDB*.msi").FirstOrDefault()
                         If preserved Is Nothing Then
-                            failure = Result(VelratoLocalEngineInstallCode.Offline, "", 0)
+                            failure = Result(SilaLocalEngineInstallCode.Offline, "", 0)
                         Else
                             msiPath = preserved
                         End If
                     Case Else
-                        failure = Result(VelratoLocalEngineInstallCode.DownloadFailed, "download status " & lastStatus.ToString(), 0)
+                        failure = Result(SilaLocalEngineInstallCode.DownloadFailed, "download status " & lastStatus.ToString(), 0)
                 End Select
                 If msiPath = "" Then
                     Return Nothing
@@ -550,21 +550,21 @@ Public NotInheritable Class VelratoReferenceLocalEngineInstaller
         Try
             size = New FileInfo(msiPath).Length
         Catch ex As IOException
-            failure = Result(VelratoLocalEngineInstallCode.DownloadFailed, "technician file unreadable", 0)
+            failure = Result(SilaLocalEngineInstallCode.DownloadFailed, "technician file unreadable", 0)
             Return Nothing
         Catch ex2 As UnauthorizedAccessException
-            failure = Result(VelratoLocalEngineInstallCode.DownloadFailed, "technician file unreadable", 0)
+            failure = Result(SilaLocalEngineInstallCode.DownloadFailed, "technician file unreadable", 0)
             Return Nothing
         Catch ex3 As ArgumentException
-            failure = Result(VelratoLocalEngineInstallCode.DownloadFailed, "technician file unreadable", 0)
+            failure = Result(SilaLocalEngineInstallCode.DownloadFailed, "technician file unreadable", 0)
             Return Nothing
         Catch ex4 As NotSupportedException
-            failure = Result(VelratoLocalEngineInstallCode.DownloadFailed, "technician file unreadable", 0)
+            failure = Result(SilaLocalEngineInstallCode.DownloadFailed, "technician file unreadable", 0)
             Return Nothing
         End Try
         ' Size is checked before copying, so an oversized file is never copied.
         If size > seams.Options.MaxPackageBytes Then
-            failure = Result(VelratoLocalEngineInstallCode.TooLarge, "", 0)
+            failure = Result(SilaLocalEngineInstallCode.TooLarge, "", 0)
             Return Nothing
         End If
         report("يستعمل الملف الذي وضعه الفني (يخضع للفحص نفسه)…")
@@ -592,23 +592,23 @@ Public NotInheritable Class VelratoReferenceLocalEngineInstaller
         ' Cheap checks first: size cap, exact declared size, then the hash, and only then the
         ' signature and MSI properties.
         If locked.Length > seams.Options.MaxPackageBytes Then
-            Return Result(VelratoLocalEngineInstallCode.TooLarge, "", 0)
+            Return Result(SilaLocalEngineInstallCode.TooLarge, "", 0)
         End If
         If locked.Length <> package.SizeBytes Then
-            Return Result(VelratoLocalEngineInstallCode.SizeMismatch, "size " & locked.Length.ToString(CultureInfo.InvariantCulture), 0)
+            Return Result(SilaLocalEngineInstallCode.SizeMismatch, "size " & locked.Length.ToString(CultureInfo.InvariantCulture), 0)
         End If
         If Not ShaMatches(locked, package.Sha256) Then
-            Return Result(VelratoLocalEngineInstallCode.HashMismatch, "", 0)
+            Return Result(SilaLocalEngineInstallCode.HashMismatch, "", 0)
         End If
 
         Dim sig As LocalEngineSignatureResult = seams.Signature.Verify(path)
         If Not sig.TrustValid Then
-            Return Result(VelratoLocalEngineInstallCode.SignatureInvalid, sig.Reason, 0)
+            Return Result(SilaLocalEngineInstallCode.SignatureInvalid, sig.Reason, 0)
         End If
         ' Both the leaf signer and the chain root must be Microsoft. A valid signature from anyone
         ' else is rejected.
         If Not sig.SignerIsMicrosoft OrElse Not sig.RootIsMicrosoft Then
-            Return Result(VelratoLocalEngineInstallCode.SignerNotMicrosoft, "signer " & sig.SignerSubject & If(sig.Reason <> "", " " & sig.Reason, ""), 0)
+            Return Result(SilaLocalEngineInstallCode.SignerNotMicrosoft, "signer " & sig.SignerSubject & If(sig.Reason <> "", " " & sig.Reason, ""), 0)
         End If
 
         Dim info As LocalEngineMsiInfo = seams.MsiInspector.Read(path)
@@ -620,7 +620,7 @@ Public NotInheritable Class VelratoReferenceLocalEngineInstaller
            OrElse Not Regex.IsMatch(info.ProductName, "(?i)\bLocalDB\b") _
            OrElse Not info.ProductVersion.StartsWith(firstMajor.ToString(CultureInfo.InvariantCulture) & ".", StringComparison.Ordinal) _
            OrElse info.Manufacturer.IndexOf("Microsoft", StringComparison.OrdinalIgnoreCase) < 0 Then
-            Return Result(VelratoLocalEngineInstallCode.NotLocalDbPackage, "product " & info.ProductName & " " & info.ProductVersion, 0)
+            Return Result(SilaLocalEngineInstallCode.NotLocalDbPackage, "product " & info.ProductName & " " & info.ProductVersion, 0)
         End If
         Return Nothing
     End Function

@@ -87,7 +87,7 @@ Public NotInheritable Class VelratoReferenceRefreshResult
     Public Property MegabytesPerSecond As Double
 
     ''' <summary>Source-vs-superset column drift (§4.3).</summary>
-    Public Property Schema As VelratoReferenceSchemaResult
+    Public Property Schema As SilaReferenceSchemaResult
 
     ''' <summary>Data-destructive-smell guard evaluation (§2.6).</summary>
     Public Property Guard As VelratoReferenceGuardResult

@@ -10,9 +10,9 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
     ''' Both connections are always disposed. Seconds is set again here, so it covers connecting
     ''' too.
     ''' </summary>
-    Public Shared Function Apply(sourceConnectionString As String, targetConnectionString As String, options As VelratoReferenceOptions) As VelratoReferenceSchemaResult
-        Dim res As New VelratoReferenceSchemaResult()
-        Dim opt As VelratoReferenceOptions = If(options, New VelratoReferenceOptions())
+    Public Shared Function Apply(sourceConnectionString As String, targetConnectionString As String, options As SilaReferenceOptions) As SilaReferenceSchemaResult
+        Dim res As New SilaReferenceSchemaResult()
+        Dim opt As SilaReferenceOptions = If(options, New SilaReferenceOptions())
         Dim sw As Stopwatch = Stopwatch.StartNew()
         Dim src As VelratoReferenceDb = Nothing
         Dim tgt As VelratoReferenceDb = Nothing
@@ -50,7 +50,7 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
     ''' Catalogs are read from the source and then from the target. Only round trips made during
     ''' this call are added to SourceRoundTrips.
     ''' </summary>
-    Friend Shared Sub ApplyCore(src As VelratoReferenceDb, tgt As VelratoReferenceDb, opt As VelratoReferenceOptions, res As VelratoReferenceSchemaResult)
+    Friend Shared Sub ApplyCore(src As VelratoReferenceDb, tgt As VelratoReferenceDb, opt As SilaReferenceOptions, res As SilaReferenceSchemaResult)
         Dim sw As Stopwatch = Stopwatch.StartNew()
         Dim trips0 As Integer = src.RoundTrips
         Try

@@ -128,7 +128,7 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
             "('V','FN','IF','TF','P');" & QuickSignatureSql & ";"
     End Function
 
-    Friend Shared Function ReadModel(db As VelratoReferenceDb, opt As VelratoReferenceOptions) As VelratoReferenceModel
+    Friend Shared Function ReadModel(db As VelratoReferenceDb, opt As SilaReferenceOptions) As VelratoReferenceModel
         Dim ds As DataSet = db.FillSet(CatalogSql(), opt.CommandTimeoutSeconds, Nothing)
         Dim m As New VelratoReferenceModel()
 
@@ -325,7 +325,7 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
     ''' another. Example: sales to lookup to util takes three passes. Only same-database
     ''' references are counted.
     ''' </summary>
-    Private Shared Function ComputeScope(sm As VelratoReferenceModel, policy As VelratoReferencePolicy, res As VelratoReferenceSchemaResult) As HashSet(Of String)
+    Private Shared Function ComputeScope(sm As VelratoReferenceModel, policy As VelratoReferencePolicy, res As SilaReferenceSchemaResult) As HashSet(Of String)
         Dim scope As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Dim existing As New HashSet(Of String)(sm.Schemas, StringComparer.OrdinalIgnoreCase)
         For Each s As String In policy.CloneSchemas
@@ -392,7 +392,7 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
     ''' The fingerprint is written only when velrato_ref.Catalog exists and the run finished Ok,
     ''' and only to the row with Id 1.
     ''' </summary>
-    Private Shared Sub StoreFingerprint(tgt As VelratoReferenceDb, res As VelratoReferenceSchemaResult)
+    Private Shared Sub StoreFingerprint(tgt As VelratoReferenceDb, res As SilaReferenceSchemaResult)
         If tgt.Scalar("SELECT OBJECT_ID(N'velrato_ref.Catalog')") Is Nothing Then Return
         If res.Status <> VelratoReferenceStatus.Ok Then Return
         tgt.NonQuery("UPDATE velrato_ref.Catalog SET SchemaFingerprint = @f, QuickSignature = @q WHERE Id = 1", 0, New SqlParameter() { _
@@ -402,8 +402,8 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
 
     Private NotInheritable Class Ctx
         Public Tgt As VelratoReferenceDb
-        Public Res As VelratoReferenceSchemaResult
-        Public Opt As VelratoReferenceOptions
+        Public Res As SilaReferenceSchemaResult
+        Public Opt As SilaReferenceOptions
         Public TargetCollation As String
         Public Critical As Boolean
     End Class
@@ -414,7 +414,7 @@ Partial Public NotInheritable Class VelratoReferenceSchemaCloner
     ''' module retry, and indexes last. Each step needs the objects made by the ones before it.
     ''' Critical failures come back through the ByRef flag.
     ''' </summary>
-    Private Shared Sub ApplyDifference(sm As VelratoReferenceModel, tm As VelratoReferenceModel, scope As HashSet(Of String), tgt As VelratoReferenceDb, opt As VelratoReferenceOptions, res As VelratoReferenceSchemaResult, ByRef critical As Boolean)
+    Private Shared Sub ApplyDifference(sm As VelratoReferenceModel, tm As VelratoReferenceModel, scope As HashSet(Of String), tgt As VelratoReferenceDb, opt As SilaReferenceOptions, res As SilaReferenceSchemaResult, ByRef critical As Boolean)
         Dim cx As New Ctx() With {.Tgt = tgt, .Res = res, .Opt = opt, .TargetCollation = tm.Collation}
         Dim tschemas As New HashSet(Of String)(tm.Schemas, StringComparer.OrdinalIgnoreCase)
         Dim ttypes As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)

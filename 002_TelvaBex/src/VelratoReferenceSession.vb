@@ -18,7 +18,7 @@ Public NotInheritable Class VelratoReferenceSession
 
     Friend Shared BranchOwner As IWin32Window
     Friend Shared OfflineRoot As Func(Of String) = Function() VelratoOfflineStore.DefaultRoot()
-    Friend Shared LicenceGate As Func(Of VelratoOfflineCompanyCard, VelratoOfflineLicenceDecision) =
+    Friend Shared LicenceGate As Func(Of SilaOfflineCompanyCard, SilaOfflineLicenceDecision) =
         Function(company) VelratoOfflineDesk.CheckLicence(company)
 
     Private Sub New()
@@ -53,9 +53,9 @@ Public NotInheritable Class VelratoReferenceSession
         Dim rootFolder As String = OfflineRoot()
         Dim copyFolder As String = VelratoReferenceTicket.FolderOf(rootFolder, ticket.CompanyKey)
         ' The company key must match exactly, case-sensitively.
-        Dim company As VelratoOfflineCompanyCard = VelratoOfflineLogin.ListProvisionedCompanies(rootFolder).Companies.FirstOrDefault(Function(c) String.Equals(c.CompanyKey, ticket.CompanyKey, StringComparison.Ordinal))
+        Dim company As SilaOfflineCompanyCard = VelratoOfflineLogin.ListProvisionedCompanies(rootFolder).Companies.FirstOrDefault(Function(c) String.Equals(c.CompanyKey, ticket.CompanyKey, StringComparison.Ordinal))
         If company Is Nothing Then Return Refuse(VelratoReferenceEnterStatus.CompanyUnknown, "card", CompanyUnknownLine)
-        Dim licence As VelratoOfflineLicenceDecision = LicenceGate(company)
+        Dim licence As SilaOfflineLicenceDecision = LicenceGate(company)
         ' A missing decision counts as a refusal. A fixed line is used when the decision carries
         ' no message.
         If licence Is Nothing OrElse Not licence.Allowed Then Return Refuse(VelratoReferenceEnterStatus.LicenceRefused, If(licence Is Nothing, "licence", "licence-" & licence.Reason), If(licence Is Nothing OrElse String.IsNullOrEmpty(licence.Message), "تعذر التحقق من ترخيص هذا الجهاز دون اتصال. اتصل بالإنترنت وافتح البرنامج مرة.", licence.Message))

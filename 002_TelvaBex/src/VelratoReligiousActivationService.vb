@@ -18,14 +18,14 @@ Public NotInheritable Class VelratoReligiousRemoteManifest
     ''' <summary>
     ''' This has no initializer, so it stays Nothing when the key is absent, as Rollback does.
     ''' </summary>
-    <JsonProperty("basePackage")> Public Property BasePackage As VelratoReligiousRemotePackageEntry
+    <JsonProperty("basePackage")> Public Property BasePackage As SilaReligiousRemotePackageEntry
     ''' <summary>
     ''' When the feed omits "updates", the initializer leaves an empty list rather than Nothing.
     ''' The same holds for revokedPackageIds below.
     ''' </summary>
-    <JsonProperty("updates")> Public Property Updates As New List(Of VelratoReligiousRemotePackageEntry)()
+    <JsonProperty("updates")> Public Property Updates As New List(Of SilaReligiousRemotePackageEntry)()
     <JsonProperty("revokedPackageIds")> Public Property RevokedPackageIds As New List(Of String)()
-    <JsonProperty("rollback")> Public Property Rollback As VelratoReligiousRemoteRollback
+    <JsonProperty("rollback")> Public Property Rollback As SilaReligiousRemoteRollback
     <JsonProperty("disableReligiousNotifications")> Public Property DisableReligiousNotifications As Boolean
 End Class
 

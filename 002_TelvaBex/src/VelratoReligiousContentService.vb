@@ -4,8 +4,8 @@ Public NotInheritable Class VelratoReligiousContentService
     Private Sub New()
     End Sub
 
-    Public Shared Function SelectDailyContent(package As VelratoReligiousPackage, value As Date) As VelratoReligiousContentItem
-        Dim items As List(Of VelratoReligiousContentItem) = GetCarouselItems(package)
+    Public Shared Function SelectDailyContent(package As SilaReligiousPackage, value As Date) As SilaReligiousContentItem
+        Dim items As List(Of SilaReligiousContentItem) = GetCarouselItems(package)
         If items.Count = 0 Then Return Nothing
         ' DayOfYear runs from 1 to 366. With 5 items, day 1 gives index 0 and day 7 gives index 1.
         ' In a leap year, day 366 gives 0 and the next Jan 1 gives 0 again.
@@ -13,16 +13,16 @@ Public NotInheritable Class VelratoReligiousContentService
         Return items(index)
     End Function
 
-    Public Shared Function GetCarouselItems(package As VelratoReligiousPackage) As List(Of VelratoReligiousContentItem)
+    Public Shared Function GetCarouselItems(package As SilaReligiousPackage) As List(Of SilaReligiousContentItem)
         ' Never returns Nothing, so callers can test Count directly.
-        If package Is Nothing OrElse package.ContentItems Is Nothing Then Return New List(Of VelratoReligiousContentItem)()
+        If package Is Nothing OrElse package.ContentItems Is Nothing Then Return New List(Of SilaReligiousContentItem)()
         Return package.ContentItems _
             .Where(AddressOf IsApprovedActiveContent) _
             .OrderBy(Function(item) item.Id, StringComparer.OrdinalIgnoreCase) _
             .ToList()
     End Function
 
-    Public Shared Function GetQuranCarouselItems(package As VelratoReligiousPackage) As List(Of VelratoReligiousContentItem)
+    Public Shared Function GetQuranCarouselItems(package As SilaReligiousPackage) As List(Of SilaReligiousContentItem)
         Return GetCarouselItems(package) _
             .Where(Function(item)
                        ' A dua counts as Quran content only when its Id starts with "quran-".
@@ -32,7 +32,7 @@ Public NotInheritable Class VelratoReligiousContentService
             .ToList()
     End Function
 
-    Public Shared Function GetDevotionalCarouselItems(package As VelratoReligiousPackage) As List(Of VelratoReligiousContentItem)
+    Public Shared Function GetDevotionalCarouselItems(package As SilaReligiousPackage) As List(Of SilaReligiousContentItem)
         Return GetCarouselItems(package) _
             .Where(Function(item)
                        Return String.Equals(item.Category, "dhikr", StringComparison.OrdinalIgnoreCase) _
@@ -41,11 +41,11 @@ Public NotInheritable Class VelratoReligiousContentService
             .ToList()
     End Function
 
-    Public Shared Function ResolveOccasions(package As VelratoReligiousPackage, value As Date) As List(Of VelratoReligiousOccasion)
-        Dim result As New List(Of VelratoReligiousOccasion)()
+    Public Shared Function ResolveOccasions(package As SilaReligiousPackage, value As Date) As List(Of SilaReligiousOccasion)
+        Dim result As New List(Of SilaReligiousOccasion)()
         If package Is Nothing OrElse package.OccasionRules Is Nothing Then Return result
 
-        Dim hijriDay As VelratoReligiousHijriDay = FindHijriDay(package, value)
+        Dim hijriDay As SilaReligiousHijriDay = FindHijriDay(package, value)
         For Each rule In package.OccasionRules
             ' Ids listed in IsLegacyAdvanceReminder are never returned, even when their rule
             ' matches.
@@ -55,7 +55,7 @@ Public NotInheritable Class VelratoReligiousContentService
             ' If a confirmed rule has no Hijri day for the date, it is reported as Moonspotting.
             ' Rules that need no confirmation are always Confirmed.
             Dim status As VelratoReligiousHijriStatus = If(rule.RequiresConfirmation AndAlso hijriDay IsNot Nothing, hijriDay.Status, If(rule.RequiresConfirmation, VelratoReligiousHijriStatus.Moonspotting, VelratoReligiousHijriStatus.Confirmed))
-            result.Add(New VelratoReligiousOccasion() With {
+            result.Add(New SilaReligiousOccasion() With {
                 .Id = rule.Id,
                 .CaptionAr = rule.CaptionAr,
                 .Status = status,
@@ -68,14 +68,14 @@ Public NotInheritable Class VelratoReligiousContentService
         Return result.OrderByDescending(Function(item) item.Priority).ThenBy(Function(item) item.Id, StringComparer.OrdinalIgnoreCase).ToList()
     End Function
 
-    Public Shared Function FindHijriDay(package As VelratoReligiousPackage, value As Date) As VelratoReligiousHijriDay
+    Public Shared Function FindHijriDay(package As SilaReligiousPackage, value As Date) As SilaReligiousHijriDay
         If package Is Nothing OrElse package.HijriDays Is Nothing Then Return Nothing
         ' Matching is an exact ordinal compare on "yyyy-MM-dd"; the first matching entry wins.
         Dim key As String = value.Date.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
         Return package.HijriDays.FirstOrDefault(Function(item) item IsNot Nothing AndAlso String.Equals(item.Date, key, StringComparison.Ordinal))
     End Function
 
-    Private Shared Function Matches(rule As VelratoReligiousOccasionRule, gregorianDate As Date, hijriDay As VelratoReligiousHijriDay) As Boolean
+    Private Shared Function Matches(rule As SilaReligiousOccasionRule, gregorianDate As Date, hijriDay As SilaReligiousHijriDay) As Boolean
         If String.Equals(rule.Kind, "Weekday", StringComparison.OrdinalIgnoreCase) Then
             ' DayOfWeek numbers run from Sunday = 0 to Saturday = 6.
             Return rule.DayOfWeek.HasValue AndAlso rule.DayOfWeek.Value = CInt(gregorianDate.DayOfWeek)
@@ -112,7 +112,7 @@ Public NotInheritable Class VelratoReligiousContentService
     ''' <summary>
     ''' An item is also excluded when its reviewer and approver are the same name, ignoring case.
     ''' </summary>
-    Private Shared Function IsApprovedActiveContent(item As VelratoReligiousContentItem) As Boolean
+    Private Shared Function IsApprovedActiveContent(item As SilaReligiousContentItem) As Boolean
         ' Only reviewed and approved content may leave the offline package
         ' and reach the religious carousel.
         Return item IsNot Nothing _

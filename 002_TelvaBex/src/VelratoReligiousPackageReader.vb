@@ -29,7 +29,7 @@ Public NotInheritable Class VelratoReligiousPackageReader
     ''' Payloads are read and hashed only after the signed manifest is accepted.
     ''' </summary>
     Public Shared Function Load(packagePath As String,
-                                publicKeys As IDictionary(Of String, String)) As VelratoReligiousPackage
+                                publicKeys As IDictionary(Of String, String)) As SilaReligiousPackage
         If String.IsNullOrWhiteSpace(packagePath) OrElse Not File.Exists(packagePath) Then
             Throw New FileNotFoundException("Religious package was not found.", packagePath)
         End If
@@ -45,7 +45,7 @@ Public NotInheritable Class VelratoReligiousPackageReader
             Dim signatureEntry = FindRequiredEntry(archive, "manifest.sig")
             Dim manifestBytes = ReadEntryBytes(manifestEntry, MaximumEntryBytes)
             Dim signatureBytes = ReadEntryBytes(signatureEntry, MaximumEntryBytes)
-            Dim manifest = Deserialize(Of VelratoReligiousPackageManifest)(manifestBytes, "manifest.json")
+            Dim manifest = Deserialize(Of SilaReligiousPackageManifest)(manifestBytes, "manifest.json")
             ValidateManifest(manifest)
             ' The signature covers the manifest bytes exactly as stored, so reformatting or
             ' re-serializing manifest.json breaks verification. KeyId picks the key from
@@ -102,7 +102,7 @@ Public NotInheritable Class VelratoReligiousPackageReader
         End If
     End Sub
 
-    Private Shared Sub ValidateManifest(manifest As VelratoReligiousPackageManifest)
+    Private Shared Sub ValidateManifest(manifest As SilaReligiousPackageManifest)
         If manifest Is Nothing Then Throw New InvalidDataException("Religious package manifest is empty.")
         ' Only schema 1 is accepted. A new schema needs a change here.
         If manifest.SchemaVersion <> 1 Then Throw New InvalidDataException("Unsupported religious package schema.")
@@ -145,7 +145,7 @@ Public NotInheritable Class VelratoReligiousPackageReader
     ''' Status is trimmed and compared case-insensitively. DevelopmentOnly skips every check below
     ''' it, so the license, evidence and approval fields apply only to Production.
     ''' </summary>
-    Private Shared Sub ValidateDistributionGovernance(manifest As VelratoReligiousPackageManifest)
+    Private Shared Sub ValidateDistributionGovernance(manifest As SilaReligiousPackageManifest)
         Dim status = If(manifest.DistributionStatus, String.Empty).Trim()
         If Not String.Equals(status, "DevelopmentOnly", StringComparison.OrdinalIgnoreCase) AndAlso
            Not String.Equals(status, "Production", StringComparison.OrdinalIgnoreCase) Then
@@ -173,7 +173,7 @@ Public NotInheritable Class VelratoReligiousPackageReader
     End Sub
 
     Private Shared Function LoadAndVerifyPayloads(archive As ZipArchive,
-                                                  manifest As VelratoReligiousPackageManifest) _
+                                                  manifest As SilaReligiousPackageManifest) _
                                                   As Dictionary(Of String, Byte())
         Dim expectedNames = New HashSet(Of String)(
             manifest.Files.Select(Function(entry) entry.Path), StringComparer.OrdinalIgnoreCase)
@@ -207,15 +207,15 @@ Public NotInheritable Class VelratoReligiousPackageReader
 
     End Function
 
-    Private Shared Function BuildPackage(manifest As VelratoReligiousPackageManifest,
-                                         payloads As Dictionary(Of String, Byte())) As VelratoReligiousPackage
+    Private Shared Function BuildPackage(manifest As SilaReligiousPackageManifest,
+                                         payloads As Dictionary(Of String, Byte())) As SilaReligiousPackage
         ' cities.json must be present. The other lists become empty when their file is absent.
-        Dim cities = DeserializeRequiredList(Of VelratoReligiousCity)(payloads, "cities.json")
-        Dim hijri = DeserializeOptionalList(Of VelratoReligiousHijriDay)(payloads, "hijri.json")
-        Dim content = DeserializeOptionalList(Of VelratoReligiousContentItem)(payloads, "content.json")
-        Dim rules = DeserializeOptionalList(Of VelratoReligiousOccasionRule)(payloads, "rules.json")
+        Dim cities = DeserializeRequiredList(Of SilaReligiousCity)(payloads, "cities.json")
+        Dim hijri = DeserializeOptionalList(Of SilaReligiousHijriDay)(payloads, "hijri.json")
+        Dim content = DeserializeOptionalList(Of SilaReligiousContentItem)(payloads, "content.json")
+        Dim rules = DeserializeOptionalList(Of SilaReligiousOccasionRule)(payloads, "rules.json")
         Dim reminders = DeserializeOptionalList(Of VelratoReligiousAdvanceReminderRule)(payloads, "reminders.json")
-        Dim prayerDays As New Dictionary(Of String, VelratoReligiousCalendarDay)(StringComparer.OrdinalIgnoreCase)
+        Dim prayerDays As New Dictionary(Of String, SilaReligiousCalendarDay)(StringComparer.OrdinalIgnoreCase)
         ' Any listed path under "prayers/" ending in .json counts, including nested folders.
         For Each payload In payloads
             If Not payload.Key.StartsWith("prayers/", StringComparison.OrdinalIgnoreCase) OrElse
@@ -225,10 +225,10 @@ Public NotInheritable Class VelratoReligiousPackageReader
             ' The file name is the city code: "prayers/city1.json" gives "city1". Files in
             ' different folders with the same name share a code.
             Dim cityCode = Path.GetFileNameWithoutExtension(payload.Key)
-            Dim records = Deserialize(Of List(Of VelratoReligiousPrayerDayRecord))(payload.Value, payload.Key)
+            Dim records = Deserialize(Of List(Of SilaReligiousPrayerDayRecord))(payload.Value, payload.Key)
             For Each record In records
                 Dim prayerDay = ConvertPrayerDay(cityCode, record)
-                Dim key = VelratoReligiousPackage.BuildDayKey(cityCode, prayerDay.GregorianDate)
+                Dim key = SilaReligiousPackage.BuildDayKey(cityCode, prayerDay.GregorianDate)
                 ' One day per city and date across all prayer files. A repeat throws instead of
                 ' overwriting.
                 If prayerDays.ContainsKey(key) Then
@@ -238,7 +238,7 @@ Public NotInheritable Class VelratoReligiousPackageReader
             Next
         Next
 
-        Dim package = New VelratoReligiousPackage(manifest, cities, prayerDays, hijri, content, rules, reminders)
+        Dim package = New SilaReligiousPackage(manifest, cities, prayerDays, hijri, content, rules, reminders)
         ' Validation runs on the fully assembled package. All errors are reported together, joined
         ' by " | ".
         Dim errors = VelratoReligiousPackageValidator.Validate(package)
@@ -249,8 +249,8 @@ Public NotInheritable Class VelratoReligiousPackageReader
     End Function
 
     Private Shared Function ConvertPrayerDay(cityCode As String,
-                                             record As VelratoReligiousPrayerDayRecord) _
-                                             As VelratoReligiousCalendarDay
+                                             record As SilaReligiousPrayerDayRecord) _
+                                             As SilaReligiousCalendarDay
         If record Is Nothing Then Throw New InvalidDataException("Prayer day record is empty.")
         Dim gregorian As Date
         ' Only the exact form "2024-03-01" is accepted, in invariant culture.
@@ -259,7 +259,7 @@ Public NotInheritable Class VelratoReligiousPackageReader
             DateTimeStyles.None, gregorian) Then
             Throw New InvalidDataException("Prayer day date is invalid: " & record.Date)
         End If
-        Return New VelratoReligiousCalendarDay With {
+        Return New SilaReligiousCalendarDay With {
             .CityCode = cityCode,
             .GregorianDate = gregorian.Date,
             .Times = New VelratoReligiousPrayerTimes With {

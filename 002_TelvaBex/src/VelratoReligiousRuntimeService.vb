@@ -35,13 +35,13 @@ Public NotInheritable Class VelratoReligiousRuntimeService
     Private ReadOnly _updateGate As New SemaphoreSlim(1, 1)
 
     Private _stateStore As VelratoReligiousDeviceStateStore
-    Private _settingsRepository As VelratoReligiousSettingsRepository
-    Private _packageService As VelratoReligiousPackageService
+    Private _settingsRepository As SilaReligiousSettingsRepository
+    Private _packageService As SilaReligiousPackageService
     Private _updateClient As VelratoReligiousUpdateClient
-    Private _scheduleService As VelratoReligiousScheduleService
+    Private _scheduleService As SilaReligiousScheduleService
     Private _httpClient As HttpClient
-    Private _companySettings As New VelratoReligiousCompanySettings()
-    Private _effectiveSettings As New VelratoReligiousEffectiveSettings()
+    Private _companySettings As New SilaReligiousCompanySettings()
+    Private _effectiveSettings As New SilaReligiousEffectiveSettings()
     Private _deviceState As New VelratoReligiousDeviceState()
     Private _initialized As Boolean
     Private _disposed As Boolean
@@ -50,7 +50,7 @@ Public NotInheritable Class VelratoReligiousRuntimeService
     Private _sessionSoundMuted As Boolean
 
     Public Event SnapshotChanged(sender As Object, e As EventArgs)
-    Public Event NotificationDue(sender As Object, scheduledEvent As VelratoReligiousScheduledEvent)
+    Public Event NotificationDue(sender As Object, scheduledEvent As SilaReligiousScheduledEvent)
     Public Event DiagnosticChanged(sender As Object, message As String)
 
     Public Sub New(applicationName As String, serverName As String, databaseName As String, connectionString As String, applicationDirectory As String, userId As Integer)
@@ -70,7 +70,7 @@ Public NotInheritable Class VelratoReligiousRuntimeService
         End Get
     End Property
 
-    Public ReadOnly Property EffectiveSettings As VelratoReligiousEffectiveSettings
+    Public ReadOnly Property EffectiveSettings As SilaReligiousEffectiveSettings
         Get
             SyncLock _syncRoot
                 Dim settings = CopyEffectiveSettings(_effectiveSettings)
@@ -101,7 +101,7 @@ Public NotInheritable Class VelratoReligiousRuntimeService
         RaiseEvent SnapshotChanged(Me, EventArgs.Empty)
     End Sub
 
-    Public ReadOnly Property CompanySettings As VelratoReligiousCompanySettings
+    Public ReadOnly Property CompanySettings As SilaReligiousCompanySettings
         Get
             SyncLock _syncRoot
                 Return CopyCompanySettings(_companySettings)
@@ -117,22 +117,22 @@ Public NotInheritable Class VelratoReligiousRuntimeService
         End Get
     End Property
 
-    Public ReadOnly Property ActivePackage As VelratoReligiousPackage
+    Public ReadOnly Property ActivePackage As SilaReligiousPackage
         Get
             Return If(_packageService Is Nothing, Nothing, _packageService.ActivePackage)
         End Get
     End Property
 
-    Public ReadOnly Property PackageHealth As VelratoReligiousPackageHealth
+    Public ReadOnly Property PackageHealth As SilaReligiousPackageHealth
         Get
-            Return If(_packageService Is Nothing, New VelratoReligiousPackageHealth(), _packageService.Health)
+            Return If(_packageService Is Nothing, New SilaReligiousPackageHealth(), _packageService.Health)
         End Get
     End Property
 
-    Public ReadOnly Property Cities As List(Of VelratoReligiousCity)
+    Public ReadOnly Property Cities As List(Of SilaReligiousCity)
         Get
             Dim package = ActivePackage
-            If package Is Nothing Then Return New List(Of VelratoReligiousCity)()
+            If package Is Nothing Then Return New List(Of SilaReligiousCity)()
             ' Null entries are dropped, and cities are ordered by NameAr using the current
             ' culture's comparer.
             Return package.Cities _
@@ -175,7 +175,7 @@ Public NotInheritable Class VelratoReligiousRuntimeService
         _emergencyNotificationsDisabled = _deviceState.EmergencyReligiousNotificationsDisabled
 
         Dim publicKeys = VelratoReligiousTrustedKeys.GetPublicKeys()
-        _packageService = New VelratoReligiousPackageService(
+        _packageService = New SilaReligiousPackageService(
             _stateStore,
             publicKeys,
             Nothing,
@@ -212,7 +212,7 @@ Public NotInheritable Class VelratoReligiousRuntimeService
             Function() DateTimeOffset.UtcNow)
         ' The lambda reads ActivePackage on each call, so the scheduler sees packages loaded after
         ' an update without being rebuilt.
-        _scheduleService = New VelratoReligiousScheduleService(
+        _scheduleService = New SilaReligiousScheduleService(
             Function() _packageService.ActivePackage,
             _stateStore,
             AddressOf HandleNotificationDue,
@@ -235,14 +235,14 @@ Public NotInheritable Class VelratoReligiousRuntimeService
     End Function
 
     Private Async Function LoadCompanySettingsAsync(cancellationToken As CancellationToken) As Task
-        Dim repository As VelratoReligiousSettingsRepository = Nothing
+        Dim repository As SilaReligiousSettingsRepository = Nothing
         ' With no connection string the repository is never assigned, so SaveCompanySettings
         ' throws InvalidOperationException.
         If String.IsNullOrWhiteSpace(_connectionString) Then Return
-        repository = New VelratoReligiousSettingsRepository(_connectionString)
+        repository = New SilaReligiousSettingsRepository(_connectionString)
 
         Try
-            Dim settings As VelratoReligiousCompanySettings = Await Task.Run(Function()
+            Dim settings As SilaReligiousCompanySettings = Await Task.Run(Function()
                                                                               repository.EnsureSchema()
                                                                               Return repository.Load()
                                                                           End Function, cancellationToken).ConfigureAwait(False)
@@ -267,7 +267,7 @@ Public NotInheritable Class VelratoReligiousRuntimeService
         End Try
     End Function
 
-    Public Function GetDaySnapshot(libyaNow As DateTimeOffset) As VelratoReligiousDaySnapshot
+    Public Function GetDaySnapshot(libyaNow As DateTimeOffset) As SilaReligiousDaySnapshot
         Dim packageService = _packageService
         Dim settings = EffectiveSettings
         ' Any offset passed in is normalised to +02:00 before the day is selected.
@@ -285,7 +285,7 @@ Public NotInheritable Class VelratoReligiousRuntimeService
         Return snapshot
     End Function
 
-    Public Sub SaveCompanySettings(settings As VelratoReligiousCompanySettings)
+    Public Sub SaveCompanySettings(settings As SilaReligiousCompanySettings)
         ThrowIfDisposed()
         If settings Is Nothing Then Throw New ArgumentNullException(NameOf(settings))
         Dim repository = _settingsRepository
@@ -343,7 +343,7 @@ Public NotInheritable Class VelratoReligiousRuntimeService
         _scheduleService.Start(_userId, settings.CityCode, settings.ToNotificationPreferences())
     End Sub
 
-    Private Sub HandleNotificationDue(scheduledEvent As VelratoReligiousScheduledEvent)
+    Private Sub HandleNotificationDue(scheduledEvent As SilaReligiousScheduledEvent)
         If scheduledEvent Is Nothing OrElse _disposed Then Return
         RaiseEvent NotificationDue(Me, scheduledEvent)
     End Sub
@@ -379,9 +379,9 @@ Public NotInheritable Class VelratoReligiousRuntimeService
     ''' Copies the six fields one by one. A new settings field must be added here or it is lost on
     ''' load and save.
     ''' </summary>
-    Private Shared Function CopyCompanySettings(source As VelratoReligiousCompanySettings) As VelratoReligiousCompanySettings
-        If source Is Nothing Then Return New VelratoReligiousCompanySettings()
-        Return New VelratoReligiousCompanySettings With {
+    Private Shared Function CopyCompanySettings(source As SilaReligiousCompanySettings) As SilaReligiousCompanySettings
+        If source Is Nothing Then Return New SilaReligiousCompanySettings()
+        Return New SilaReligiousCompanySettings With {
             .PanelEnabled = source.PanelEnabled,
             .CityCode = source.CityCode,
             .PrayerNotifications = source.PrayerNotifications,
@@ -391,9 +391,9 @@ Public NotInheritable Class VelratoReligiousRuntimeService
         }
     End Function
 
-    Private Shared Function CopyEffectiveSettings(source As VelratoReligiousEffectiveSettings) As VelratoReligiousEffectiveSettings
-        If source Is Nothing Then Return New VelratoReligiousEffectiveSettings()
-        Return New VelratoReligiousEffectiveSettings With {
+    Private Shared Function CopyEffectiveSettings(source As SilaReligiousEffectiveSettings) As SilaReligiousEffectiveSettings
+        If source Is Nothing Then Return New SilaReligiousEffectiveSettings()
+        Return New SilaReligiousEffectiveSettings With {
             .PanelEnabled = source.PanelEnabled,
             .CityCode = source.CityCode,
             .PrayerNotifications = source.PrayerNotifications,

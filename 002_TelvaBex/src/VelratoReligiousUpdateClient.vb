@@ -15,12 +15,12 @@ Public NotInheritable Class VelratoReligiousUpdateClient
     Private ReadOnly httpClient As HttpClient
     Private ReadOnly stateStore As VelratoReligiousDeviceStateStore
     Private ReadOnly _publicKeys As IDictionary(Of String, String)
-    Private ReadOnly packageProvider As Func(Of VelratoReligiousPackage)
+    Private ReadOnly packageProvider As Func(Of SilaReligiousPackage)
     Private ReadOnly allowDevelopmentPackages As Boolean
     Private ReadOnly clientVersion As Version
     Private ReadOnly utcNowProvider As Func(Of DateTimeOffset)
 
-    Public Sub New(baseUri As Uri, httpClient As HttpClient, stateStore As VelratoReligiousDeviceStateStore, publicKeys As IDictionary(Of String, String), packageProvider As Func(Of VelratoReligiousPackage), allowDevelopmentPackages As Boolean, clientVersion As Version, utcNowProvider As Func(Of DateTimeOffset))
+    Public Sub New(baseUri As Uri, httpClient As HttpClient, stateStore As VelratoReligiousDeviceStateStore, publicKeys As IDictionary(Of String, String), packageProvider As Func(Of SilaReligiousPackage), allowDevelopmentPackages As Boolean, clientVersion As Version, utcNowProvider As Func(Of DateTimeOffset))
         If baseUri Is Nothing Then Throw New ArgumentNullException(NameOf(baseUri))
         If Not String.Equals(baseUri.Scheme, Uri.UriSchemeHttps, StringComparison.OrdinalIgnoreCase) Then Throw New InvalidDataException("Religious update endpoint must use HTTPS.")
         If httpClient Is Nothing Then Throw New ArgumentNullException(NameOf(httpClient))
@@ -176,7 +176,7 @@ Public NotInheritable Class VelratoReligiousUpdateClient
         End Try
     End Function
 
-    Private Function SelectCandidate(manifest As VelratoReligiousRemoteManifest, currentPackage As VelratoReligiousPackage) As VelratoReligiousRemotePackageEntry
+    Private Function SelectCandidate(manifest As VelratoReligiousRemoteManifest, currentPackage As SilaReligiousPackage) As SilaReligiousRemotePackageEntry
         ' With no installed package the sequence is 0, so any entry with a positive sequence
         ' qualifies.
         Dim currentSequence As Long = 0
@@ -187,7 +187,7 @@ Public NotInheritable Class VelratoReligiousUpdateClient
         End If
         ' A revoked current package allows any non-revoked entry, even one with a lower sequence.
         Dim currentRevoked = Not String.IsNullOrWhiteSpace(currentPackageId) AndAlso manifest.RevokedPackageIds.Any(Function(item) String.Equals(item, currentPackageId, StringComparison.OrdinalIgnoreCase))
-        Dim candidates As New List(Of VelratoReligiousRemotePackageEntry)()
+        Dim candidates As New List(Of SilaReligiousRemotePackageEntry)()
         If manifest.BasePackage IsNot Nothing Then candidates.Add(manifest.BasePackage)
         candidates.AddRange(manifest.Updates.Where(Function(item) item IsNot Nothing))
         ' The highest sequence wins. OrderByDescending is stable, so on a tie the base package
@@ -198,7 +198,7 @@ Public NotInheritable Class VelratoReligiousUpdateClient
             FirstOrDefault()
     End Function
 
-    Private Function TryApplyRollback(manifest As VelratoReligiousRemoteManifest, currentPackage As VelratoReligiousPackage, result As VelratoReligiousUpdateResult) As Boolean
+    Private Function TryApplyRollback(manifest As VelratoReligiousRemoteManifest, currentPackage As SilaReligiousPackage, result As VelratoReligiousUpdateResult) As Boolean
         If manifest.Rollback Is Nothing Then Return False
         ' If the rollback target is already installed, nothing is reinstalled and Updated stays
         ' False. True is still returned, so no forward update is tried.
@@ -227,7 +227,7 @@ Public NotInheritable Class VelratoReligiousUpdateClient
         Return True
     End Function
 
-    Private Sub ValidateDownloadedPackage(package As VelratoReligiousPackage, candidate As VelratoReligiousRemotePackageEntry, remoteManifest As VelratoReligiousRemoteManifest)
+    Private Sub ValidateDownloadedPackage(package As SilaReligiousPackage, candidate As SilaReligiousRemotePackageEntry, remoteManifest As VelratoReligiousRemoteManifest)
         ValidatePackagePolicy(package)
         If Not String.Equals(package.Manifest.PackageId, candidate.PackageId, StringComparison.OrdinalIgnoreCase) OrElse
            package.Manifest.ReleaseSequence <> candidate.Sequence Then
@@ -238,7 +238,7 @@ Public NotInheritable Class VelratoReligiousUpdateClient
         End If
     End Sub
 
-    Private Sub ValidatePackagePolicy(package As VelratoReligiousPackage)
+    Private Sub ValidatePackagePolicy(package As SilaReligiousPackage)
         ' A missing or blank status trims to empty and is rejected as unsupported. Only
         ' "Production" and "DevelopmentOnly" are accepted.
         Dim distribution = If(package.Manifest.DistributionStatus, String.Empty).Trim()
@@ -260,7 +260,7 @@ Public NotInheritable Class VelratoReligiousUpdateClient
         If manifest.SchemaVersion <> 1 Then Throw New InvalidDataException("Unsupported remote religious manifest schema.")
         If manifest.ReleaseSequence <= 0 Then Throw New InvalidDataException("Remote release sequence is invalid.")
         If String.IsNullOrWhiteSpace(manifest.KeyId) Then Throw New InvalidDataException("Remote manifest keyId is missing.")
-        If manifest.Updates Is Nothing Then manifest.Updates = New List(Of VelratoReligiousRemotePackageEntry)()
+        If manifest.Updates Is Nothing Then manifest.Updates = New List(Of SilaReligiousRemotePackageEntry)()
         If manifest.RevokedPackageIds Is Nothing Then manifest.RevokedPackageIds = New List(Of String)()
         If manifest.Rollback IsNot Nothing Then
             If String.IsNullOrWhiteSpace(manifest.Rollback.TargetPackageId) OrElse manifest.Rollback.Sequence <= 0 Then Throw New InvalidDataException("Remote religious rollback command is invalid.")
@@ -272,7 +272,7 @@ Public NotInheritable Class VelratoReligiousUpdateClient
            (Not Version.TryParse(manifest.MinClientVersion, minClientVersion) OrElse minClientVersion > clientVersion) Then
             Throw New InvalidDataException("Remote religious release requires a newer client.")
         End If
-        Dim candidates As New List(Of VelratoReligiousRemotePackageEntry)()
+        Dim candidates As New List(Of SilaReligiousRemotePackageEntry)()
         If manifest.BasePackage IsNot Nothing Then candidates.Add(manifest.BasePackage)
         candidates.AddRange(manifest.Updates.Where(Function(item) item IsNot Nothing))
         For Each item In candidates

@@ -57,13 +57,13 @@ Public NotInheritable Class VelratoReportDefinition
     Friend Property ExcludeOpeningJournal As Boolean
 
 #Region "قالب التقرير"
-    Public Property Columns As New List(Of VelratoReportColumn)
-    Public Property Metrics As New List(Of VelratoReportMetric)
+    Public Property Columns As New List(Of SilaReportColumn)
+    Public Property Metrics As New List(Of SilaReportMetric)
     Public Property GroupBy As New List(Of String)
     ' مفتاح الحقل والاتجاه (asc | desc).
     Public Property Sort As New List(Of Tuple(Of String, String))
-    Public Property Filters As New List(Of VelratoReportFilter)
-    Public Property Having As New List(Of VelratoReportFilter)
+    Public Property Filters As New List(Of SilaReportFilter)
+    Public Property Having As New List(Of SilaReportFilter)
     Public Property Limit As Integer?
     Public Property Orientation As String = "portrait"   ' portrait | landscape
     Public Property Paper As String = "A4"               ' A4 | A5
@@ -81,20 +81,20 @@ Public NotInheritable Class VelratoReportDefinition
     ''' <summary>
     ''' تحليل التعريف وإرجاع ما ثبت فيه مع أخطاء صريحة معرَّبة.
     ''' </summary>
-    Public Shared Function Parse(json As JObject) As VelratoReportDefinitionResult
+    Public Shared Function Parse(json As JObject) As SilaReportDefinitionResult
         Dim errors As New List(Of String)
         ' Only argument, cast, format and overflow exceptions become the single generic
         ' message here; any other exception propagates to the caller.
         Try
             VelratoReportStudioPolicy.ValidateEnvelope(json, errors)
-            If errors.Count > 0 Then Return VelratoReportDefinitionResult.Fail(Nothing, errors)
+            If errors.Count > 0 Then Return SilaReportDefinitionResult.Fail(Nothing, errors)
             Return ParseCore(json)
         Catch ex As Exception When TypeOf ex Is ArgumentException OrElse
                                    TypeOf ex Is InvalidCastException OrElse
                                    TypeOf ex Is FormatException OrElse
                                    TypeOf ex Is OverflowException
             errors.Add("تعريف التقرير يحتوي قيمة غير صالحة.")
-            Return VelratoReportDefinitionResult.Fail(Nothing, errors)
+            Return SilaReportDefinitionResult.Fail(Nothing, errors)
         End Try
     End Function
 
@@ -102,12 +102,12 @@ Public NotInheritable Class VelratoReportDefinition
     ''' Collects every error instead of stopping at the first; only a null input and a missing
     ''' source object return early, and the partial definition is returned either way.
     ''' </summary>
-    Private Shared Function ParseCore(json As JObject) As VelratoReportDefinitionResult
+    Private Shared Function ParseCore(json As JObject) As SilaReportDefinitionResult
         Dim errors As New List(Of String)
         Dim d As New VelratoReportDefinition()
         If json Is Nothing Then
             errors.Add("لا يوجد تعريف.")
-            Return VelratoReportDefinitionResult.Fail(d, errors)
+            Return SilaReportDefinitionResult.Fail(d, errors)
         End If
         ' A deep clone keeps Raw unaffected by later changes to the caller's JObject.
         d.Raw = DirectCast(json.DeepClone(), JObject)
@@ -142,7 +142,7 @@ Public NotInheritable Class VelratoReportDefinition
             errors.Add("source مطلوب ككائن.")
             ' Nothing after this point can be parsed without a source, so the errors gathered
             ' so far are returned at once.
-            Return VelratoReportDefinitionResult.Fail(d, errors)
+            Return SilaReportDefinitionResult.Fail(d, errors)
         End If
         d.SourceKind = VelratoReportText.TrimTo(source.Value(Of String)("kind"), 16)
         ' An unknown kind still falls through to the dataset branch below, so further source
@@ -274,7 +274,7 @@ Public NotInheritable Class VelratoReportDefinition
                 errors.Add("عمود مكرر أو فارغ.")
                 Continue For
             End If
-            Dim b As New VelratoReportColumn() With {
+            Dim b As New SilaReportColumn() With {
                 .Key = key,
                 .Caption = VelratoReportText.TrimTo(c.Value(Of String)("caption"), 120),
                 .Visible = If(c.Value(Of Boolean?)("visible"), True),
@@ -330,7 +330,7 @@ Public NotInheritable Class VelratoReportDefinition
                 Case Else
                     errors.Add("تجميع غير معروف: " & aggText)
             End Select
-            Dim mb = New VelratoReportMetric() With {
+            Dim mb = New SilaReportMetric() With {
                 .Key = key,
                 .Caption = VelratoReportText.TrimTo(m.Value(Of String)("caption"), 120),
                 .Aggregate = agg,
@@ -367,14 +367,14 @@ Public NotInheritable Class VelratoReportDefinition
             End If
             ' An item for which Parse returns Nothing is dropped and does not count toward the
             ' cap.
-            Dim flt = VelratoReportFilter.Parse(f, errors)
+            Dim flt = SilaReportFilter.Parse(f, errors)
             If flt IsNot Nothing Then d.Filters.Add(flt)
         Next
         For Each h In ObjectsOf(json("having"))
             If d.Having.Count >= MaxHaving Then
                 errors.Add("عدد مرشحات الناتج يتجاوز الحد (" & MaxHaving & ").") : Exit For
             End If
-            Dim flt = VelratoReportFilter.Parse(h, errors)
+            Dim flt = SilaReportFilter.Parse(h, errors)
             If flt IsNot Nothing Then d.Having.Add(flt)
         Next
 
@@ -425,7 +425,7 @@ Public NotInheritable Class VelratoReportDefinition
         End If
 
         ' Ok is true only when no section recorded an error.
-        Return New VelratoReportDefinitionResult With {
+        Return New SilaReportDefinitionResult With {
             .Definition = d,
             .Errors = errors,
             .Ok = (errors.Count = 0)

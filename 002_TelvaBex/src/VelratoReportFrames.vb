@@ -275,10 +275,10 @@ Public NotInheritable Class VelratoReportFrameInfo
     ''' <summary>
     ''' Copies an inventory footer model onto the frame as totals.
     ''' </summary>
-    Public Sub AddFooterModel(model As VelratoInventoryReportFooterModel, formatter As Func(Of VelratoInventoryReportFooterMetric, String), fieldMap As IDictionary(Of String, String))
+    Public Sub AddFooterModel(model As VelratoInventoryReportFooterModel, formatter As Func(Of SilaInventoryReportFooterMetric, String), fieldMap As IDictionary(Of String, String))
         If model Is Nothing Then Return
-        For Each footerLine As VelratoInventoryReportFooterLine In model.Lines
-            For Each metric As VelratoInventoryReportFooterMetric In footerLine.Metrics
+        For Each footerLine As SilaInventoryReportFooterLine In model.Lines
+            For Each metric As SilaInventoryReportFooterMetric In footerLine.Metrics
                 Dim gridField As String = Nothing
                 ' The key is "line caption|metric caption". A key that is not in the map leaves
                 ' the total with no grid field.

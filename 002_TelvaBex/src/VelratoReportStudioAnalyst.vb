@@ -722,7 +722,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
         catalogue.Remove("templates")
         catalogue.Remove("capabilities")
         catalogue.Remove("free_query")
-        Dim logContext As New VelratoAiLogContext() With {
+        Dim logContext As New SilaAiLogContext() With {
             .Source = "report-studio-analyst",
             .UserText = turn.Prompt}
         Dim adminRoute As VelratoAiClaudeClient.Route = Nothing

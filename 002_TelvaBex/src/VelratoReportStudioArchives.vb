@@ -120,13 +120,13 @@ Friend NotInheritable Class VelratoReportStudioArchives
             Dim generation As String = VelratoPermissionEvaluator.GenerationForReader(archiveSource, parent.Actor)
             If generation Is Nothing Then Return VelratoReportStudioContext.DenyArchiveUser(archive.FiscalYear)
             Dim userRow As DataRow = VelratoPermissionDiagnostics.LoadLegacyRow(parent.Actor, archiveSource)
-            Dim snapshot As VelratoPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(parent.Actor, archiveSource, generation)
+            Dim snapshot As SilaPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(parent.Actor, archiveSource, generation)
             ' The snapshot must load from an available store and belong to the same user, or the
             ' session is denied.
             If snapshot Is Nothing OrElse snapshot.LoadFailed OrElse snapshot.StoreUnavailable OrElse snapshot.UserNo <> parent.Actor Then
                 Return VelratoReportStudioContext.DenyArchiveUser(archive.FiscalYear)
             End If
-            Dim subject As VelratoPermissionSubject = VelratoPermissionSubject.ForUser(parent.Actor, userRow, snapshot)
+            Dim subject As SilaPermissionSubject = SilaPermissionSubject.ForUser(parent.Actor, userRow, snapshot)
             Dim programSnapshot As DataTable = LoadArchiveProgram(archiveSource, parent)
             Dim currencyAllowed As Boolean = False
             Dim branchScopeAllowed As Boolean = False

@@ -79,8 +79,8 @@ Friend NotInheritable Class VelratoReportStudioCatalog
     ''' Numeric column types become measures of type number, "date" becomes a date dimension, and
     ''' anything else, including a missing type, becomes a text dimension.
     ''' </summary>
-    Friend Shared Function Metadata(item As JObject) As VelratoReportDatasetMetadata
-        Dim result As New VelratoReportDatasetMetadata With {
+    Friend Shared Function Metadata(item As JObject) As SilaReportDatasetMetadata
+        Dim result As New SilaReportDatasetMetadata With {
             .DatasetId = CType(item("key"), String),
             .Title = CType(item("title"), String),
             .Description = "بيانات تقرير سيلا الأصلي وبنفس معايير المصدر",
@@ -88,7 +88,7 @@ Friend NotInheritable Class VelratoReportStudioCatalog
         For Each column As JObject In CType(item("columns"), JArray)
             Dim type = If(CType(column("type"), String), "text")
             Dim numeric = {"number", "money", "quantity", "percent", "int"}.Contains(type)
-            Dim field As New VelratoReportFieldMetadata With {
+            Dim field As New SilaReportFieldMetadata With {
                 .Key = CType(column("key"), String),
                 .Caption = If(CType(column("label"), String), If(CType(column("caption"), String), CType(column("key"), String))),
                 .Type = If(numeric, "number", If(type = "date", "date", "text"))}
@@ -100,7 +100,7 @@ Friend NotInheritable Class VelratoReportStudioCatalog
             Dim kind = If(CType(parameter("type"), String), If(CType(parameter("kind"), String), "text"))
             Dim key = If(CType(parameter("key"), String), CType(parameter("name"), String))
             Dim isDate = kind = "date"
-            result.Params.Add(New VelratoReportFieldMetadata With {
+            result.Params.Add(New SilaReportFieldMetadata With {
                 .Key = key,
                 .Caption = If(CType(parameter("label"), String), If(CType(parameter("caption"), String), key)),
                 .Type = If(isDate, "date", If({"number", "int", "account", "branch", "item", "currency", "store", "cost", "costcenter", "project", "user"}.Contains(kind), "number", "text"))})

@@ -21,7 +21,7 @@ Public NotInheritable Class VelratoReportStudioContext
     Private Sub New(source As String, actor As Long, generation As String, permissionIdentity As String,
                     sessionKey As String, workBranch As Long, valid As Boolean, reason As String,
                     currencyAccess As Boolean, seeAll As Boolean,
-                    programSnapshot As DataTable, subject As VelratoPermissionSubject, sourceBinding As String,
+                    programSnapshot As DataTable, subject As SilaPermissionSubject, sourceBinding As String,
                     userRow As DataRow)
         mSource = source
         mActor = actor
@@ -47,7 +47,7 @@ Public NotInheritable Class VelratoReportStudioContext
     Friend Shared Function CreateArchiveContext(parent As VelratoReportStudioContext, source As String,
                                                 generation As String, currencyAccess As Boolean, seeAll As Boolean,
                                                 programSnapshot As DataTable,
-                                                subject As VelratoPermissionSubject, sourceBinding As String,
+                                                subject As SilaPermissionSubject, sourceBinding As String,
                                                 userRow As DataRow) As VelratoReportStudioContext
         If parent Is Nothing Then Throw New ArgumentNullException(NameOf(parent))
         ' Always created valid with no reason. Freshness is then checked through the parent
@@ -159,12 +159,12 @@ Public NotInheritable Class VelratoReportStudioContext
         End Get
     End Property
     Private ReadOnly mSeeAllBranches As Boolean
-    Friend ReadOnly Property Subject As VelratoPermissionSubject
+    Friend ReadOnly Property Subject As SilaPermissionSubject
         Get
             Return mSubject
         End Get
     End Property
-    Private ReadOnly mSubject As VelratoPermissionSubject
+    Private ReadOnly mSubject As SilaPermissionSubject
     Friend ReadOnly Property SourceBinding As String
         Get
             Return mSourceBinding
@@ -214,14 +214,14 @@ Public NotInheritable Class VelratoReportStudioContext
             Dim generation As String = VelratoPermissionEvaluator.GenerationForReader(source, current)
             If generation Is Nothing Then Return Deny("تعذر تثبيت جيل الصلاحيات.")
             Dim userRow As DataRow = VelratoPermissionDiagnostics.LoadLegacyRow(current, source)
-            Dim authority As VelratoPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(current, source, generation)
+            Dim authority As SilaPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(current, source, generation)
             ' A snapshot that failed to load, came from an unavailable store, or belongs to
             ' another user number is rejected rather than used.
             If authority Is Nothing OrElse authority.LoadFailed OrElse
                authority.StoreUnavailable OrElse authority.UserNo <> current Then
                 Return Deny("تعذر تثبيت صلاحيات المستخدم.")
             End If
-            Dim subject As VelratoPermissionSubject = VelratoPermissionSubject.ForUser(current, userRow, authority)
+            Dim subject As SilaPermissionSubject = SilaPermissionSubject.ForUser(current, userRow, authority)
             Dim sourceBinding As String = authority.NativeSourceBinding
             Dim currencyAccess As Boolean = False
             Dim seeAll As Boolean = False
@@ -301,12 +301,12 @@ Public NotInheritable Class VelratoReportStudioContext
             Dim user As VelratoWebPrints.PrintUser = VelratoWebPrints.LoadPrintUser(source, current)
             Dim userRow As DataRow = VelratoPermissionDiagnostics.LoadLegacyRow(current, source)
             Dim generation As String = VelratoPermissionEvaluator.GenerationForReader(source, current)
-            Dim permissionAuthority As VelratoPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(current, source, generation)
+            Dim permissionAuthority As SilaPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(current, source, generation)
             If permissionAuthority Is Nothing OrElse permissionAuthority.LoadFailed OrElse
                 permissionAuthority.StoreUnavailable OrElse permissionAuthority.UserNo <> current Then
                 Return Deny("تعذر تثبيت صلاحيات المستخدم.")
             End If
-            Dim subject As VelratoPermissionSubject = VelratoPermissionSubject.ForUser(current, userRow, permissionAuthority)
+            Dim subject As SilaPermissionSubject = SilaPermissionSubject.ForUser(current, userRow, permissionAuthority)
             ' The same private one-row settings copy as the native path.
             Dim prog As DataTable = user.Prog.Table.Clone()
             prog.ImportRow(user.Prog)
@@ -408,7 +408,7 @@ Public NotInheritable Class VelratoReportStudioContext
                Not SameCompany(OBJ.SQLconn.ConnectionString, Source) Then Return False
             ' The snapshot is reloaded for the pinned generation, and its source binding must
             ' still equal the captured one.
-            Dim current As VelratoPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(Actor, Source, Generation)
+            Dim current As SilaPermissionSnapshot = VelratoPermissionEvaluator.SnapshotForSource(Actor, Source, Generation)
             If current Is Nothing OrElse current.UserNo <> Actor Then Return False
             Return current.NativeSourceBinding = SourceBinding
         Catch

@@ -83,8 +83,8 @@ Friend NotInheritable Class VelratoReportStudioFreeQuery
         End Try
     End Function
 
-    Private Shared Function ResultMetadata(table As DataTable) As VelratoReportDatasetMetadata
-        Dim meta As New VelratoReportDatasetMetadata With {
+    Private Shared Function ResultMetadata(table As DataTable) As SilaReportDatasetMetadata
+        Dim meta As New SilaReportDatasetMetadata With {
             .DatasetId = SourceKeyValue,
             .Title = "استعلام حر",
             .Implemented = True,
@@ -92,7 +92,7 @@ Friend NotInheritable Class VelratoReportStudioFreeQuery
             .Grain = "صفوف نتيجة الاستعلام كما كتبها المدير"}
         meta.Notes.Add(LabelText)
         For Each column As DataColumn In table.Columns
-            Dim field As New VelratoReportFieldMetadata With {.Key = column.ColumnName, .Caption = column.ColumnName}
+            Dim field As New SilaReportFieldMetadata With {.Key = column.ColumnName, .Caption = column.ColumnName}
             ' The TypeCode range SByte through Decimal covers the integer, floating and decimal
             ' types. Those columns become measures.
             If System.Type.GetTypeCode(column.DataType) >= TypeCode.SByte AndAlso System.Type.GetTypeCode(column.DataType) <= TypeCode.Decimal Then
@@ -107,7 +107,7 @@ Friend NotInheritable Class VelratoReportStudioFreeQuery
         Return meta
     End Function
 
-    Private Shared Sub ApplyLabel(materialized As VelratoReportMaterialized, definition As VelratoReportDefinition, referenced As List(Of String))
+    Private Shared Sub ApplyLabel(materialized As SilaReportMaterialized, definition As VelratoReportDefinition, referenced As List(Of String))
         Dim preview = CType(materialized.Json("preview"), Newtonsoft.Json.Linq.JObject)
         preview("validation")("state") = "unverified"
         CType(preview("validation")("messages"), Newtonsoft.Json.Linq.JArray).Add(LabelText)

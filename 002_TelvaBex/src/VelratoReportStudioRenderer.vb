@@ -352,7 +352,7 @@ Friend NotInheritable Class VelratoReportStudioRenderer
         dashboard.PrintOptions.FitToHeight = 0
     End Sub
 
-    Private Shared Function DisplayCaption(column As VelratoReportColumn, run As VelratoReportRunResult) As String
+    Private Shared Function DisplayCaption(column As SilaReportColumn, run As VelratoReportRunResult) As String
         ' Caption priority is the definition's caption, then the caption from the preview columns,
         ' then the raw key.
         If Not String.IsNullOrWhiteSpace(column.Caption) Then Return column.Caption

@@ -15,7 +15,7 @@ Friend NotInheritable Class VelratoReportStudioTemplates
         Friend Title As String
         Friend Family As String
         Friend Resource As String
-        Friend PrintScope As VelratoResourceScopePredicate
+        Friend PrintScope As SilaResourceScopePredicate
     End Class
 
     Private Sub New()

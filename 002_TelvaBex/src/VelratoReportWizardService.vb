@@ -26,7 +26,7 @@ Partial Public NotInheritable Class VelratoReportWizardService
         End Select
     End Function
 
-    Private Shared Function BuildSyntheticUserText(draft As VelratoReportWizardDraft, optionItem As VelratoReportWizardOption) As String
+    Private Shared Function BuildSyntheticUserText(draft As SilaReportWizardDraft, optionItem As SilaReportWizardOption) As String
         If optionItem Is Nothing Then
             Return VelratoResultFormatter.NormalizeOutgoingText(If(draft Is Nothing, "", draft.OriginalText), Nothing)
         End If
@@ -64,7 +64,7 @@ Partial Public NotInheritable Class VelratoReportWizardService
         Return VelratoResultFormatter.NormalizeOutgoingText(String.Join(" ", parts), Nothing)
     End Function
 
-    Private Shared Function BuildNoDataMessage(draft As VelratoReportWizardDraft) As String
+    Private Shared Function BuildNoDataMessage(draft As SilaReportWizardDraft) As String
         Dim kickerText As String = If(draft Is Nothing, U(""), GetWizardOptionDisplayLabel(draft.OptionKey, draft.OptionLabel))
         Dim rangeText As String = If(draft Is Nothing, U(""), BuildCleanDateRangeDescription(draft.DateRange, draft.PeriodKey))
         Dim filterText As String = BuildCleanSlotSummary(draft)
@@ -88,9 +88,9 @@ Partial Public NotInheritable Class VelratoReportWizardService
                filterText & U("")
     End Function
 
-    Private Shared Function BuildCancelCurrentWizardPrompt(pending As VelratoPendingPlanSession, logContext As VelratoAiLogContext) As VelratoProcessResult
+    Private Shared Function BuildCancelCurrentWizardPrompt(pending As SilaPendingPlanSession, logContext As SilaAiLogContext) As SilaProcessResult
         VelratoAiSessionStore.TryConsumePendingPlan(pending.SessionId, pending.ChatId, Nothing, Nothing)
-        Return VelratoProcessResult.CreateNeedUserPick(U(""), Nothing, Nothing)
+        Return SilaProcessResult.CreateNeedUserPick(U(""), Nothing, Nothing)
     End Function
 
     Private Shared Function GetCategoryDisplayName(categoryKey As String) As String

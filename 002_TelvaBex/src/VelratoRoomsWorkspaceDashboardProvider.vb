@@ -2,7 +2,7 @@ Imports System.Threading
 
 Public NotInheritable Class VelratoRoomsWorkspaceDashboardProvider
     Inherits VelratoWorkspaceModuleDashboardProviderBase
-    Implements IVelratoWorkspacePagedModuleDashboardProvider
+    Implements ISilaWorkspacePagedModuleDashboardProvider
 
     Public Overrides ReadOnly Property ProviderKey As String
         Get
@@ -10,7 +10,7 @@ Public NotInheritable Class VelratoRoomsWorkspaceDashboardProvider
         End Get
     End Property
 
-    Public Overrides Async Function LoadAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceModuleDashboardSnapshot)
+    Public Overrides Async Function LoadAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot)
         ' Yields one row per room with a booking active today: check-in on or before today, and
         ' either no real checkout or a real checkout today or later. Deleted and DocumentWait rows
         ' are excluded, and only rows where FatoraID equals HajezID and DocumentType equals
@@ -96,7 +96,7 @@ Public NotInheritable Class VelratoRoomsWorkspaceDashboardProvider
         ' When the metrics query returns no row, row is Nothing and every Number call below
         ' receives Nothing.
         Dim row = If(table.Rows.Count = 0, Nothing, table.Rows(0))
-        Dim snapshot As New VelratoWorkspaceModuleDashboardSnapshot With {
+        Dim snapshot As New SilaWorkspaceModuleDashboardSnapshot With {
             .AccentColor = Drawing.Color.FromArgb(35, 151, 132),
             .ChartRows = chart.Rows,
             .MetricsErrorMessage = metrics.ErrorMessage,
@@ -114,7 +114,7 @@ Public NotInheritable Class VelratoRoomsWorkspaceDashboardProvider
             .DetailTitle = "الغرف وحالتها الحالية",
             .ChartKind = VelratoWorkspaceModuleChartKind.Pie,
             .EmptyMessage = "لا توجد غرف معرفة في النظام.",
-            .Capabilities = New VelratoWorkspaceDashboardCapabilities With {
+            .Capabilities = New SilaWorkspaceDashboardCapabilities With {
                 .SupportsDateRange = False,
                 .SupportsSearch = True,
                 .SupportsPaging = True,
@@ -149,7 +149,7 @@ Public NotInheritable Class VelratoRoomsWorkspaceDashboardProvider
     ''' This repeats the query text from LoadAsync. Both must change together, or page contents will
     ''' disagree with the counts and chart.
     ''' </summary>
-    Public Async Function LoadMovementPageAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage) Implements IVelratoWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
+    Public Async Function LoadMovementPageAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As CancellationToken) As Task(Of VelratoWorkspaceMovementPage) Implements ISilaWorkspacePagedModuleDashboardProvider.LoadMovementPageAsync
         Const currentState = "SELECT f.RoomID,MAX(ISNULL(f.RoomStatus,0)) AS RoomStatus, " &
             "MAX(CASE WHEN f.CheckOutDate<CAST(GETDATE() AS date) AND f.RealCheckOutDate IS NULL THEN 1 ELSE 0 END) AS IsOverdue " &
             "FROM TblFatora f WHERE ISNULL(f.Del,0)<>1 AND ISNULL(f.DocumentWait,0)<>1 " &

@@ -2,7 +2,7 @@ Imports System.Diagnostics
 Imports System.IO
 
 Public NotInheritable Class VelratoRustDeskWindowLauncher
-    Private ReadOnly _resolver As IVelratoRustDeskExecutableResolver
+    Private ReadOnly _resolver As ISilaRustDeskExecutableResolver
 
     Private ReadOnly _start As Action(Of ProcessStartInfo)
 
@@ -14,7 +14,7 @@ Public NotInheritable Class VelratoRustDeskWindowLauncher
     ''' The start delegate can be replaced so a caller controls how, or whether, a process is
     ''' launched.
     ''' </summary>
-    Public Sub New(resolver As IVelratoRustDeskExecutableResolver, start As Action(Of ProcessStartInfo))
+    Public Sub New(resolver As ISilaRustDeskExecutableResolver, start As Action(Of ProcessStartInfo))
         If resolver Is Nothing Then Throw New ArgumentNullException("resolver")
         If start Is Nothing Then Throw New ArgumentNullException("start")
         Me._resolver = resolver

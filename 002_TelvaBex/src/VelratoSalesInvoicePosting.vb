@@ -5,7 +5,7 @@
 Public NotInheritable Class VelratoSalesInvoicePosting
     Friend HeaderValues As Dictionary(Of String, Object)
     Friend ExpectedStamp As String
-    Friend Authority As VelratoQaidDocumentCommandService.CurrentAuthority
+    Friend Authority As SilaQaidDocumentCommandService.CurrentAuthority
     Friend QaidNote As String
     Friend CommittedQaidID As Long
     Friend CommittedStamp As String

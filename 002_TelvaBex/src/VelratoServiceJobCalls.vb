@@ -26,7 +26,7 @@ Public NotInheritable Class VelratoServiceJobCalls
         Dim result = VelratoServiceJobClient.RunAsync(connectionString, kind, scopeKey, payload, userLong,
             Function()
                 Dim rows As Integer = VelratoInventoryBalanceMaintenance.Refresh(connectionString, itemID, fromDate, toDate, Nothing)
-                Return New VelratoServiceJobOutcome() With {
+                Return New SilaServiceJobOutcome() With {
                     .Success = True,
                     .ResultCode = 0,
                     .ResultText = "أعيد ترصيد " & rows.ToString(Globalization.CultureInfo.InvariantCulture) & " صنفًا",

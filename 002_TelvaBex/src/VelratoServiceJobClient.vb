@@ -149,11 +149,11 @@ Public NotInheritable Class VelratoServiceJobClient
         End SyncLock
     End Sub
 
-    Private Shared Function ServiceDone(job As VelratoServiceJob) As VelratoServiceJobRunResult
-        Return New VelratoServiceJobRunResult() With {
+    Private Shared Function ServiceDone(job As VelratoServiceJob) As SilaServiceJobRunResult
+        Return New SilaServiceJobRunResult() With {
             .RanOn = "service",
             .JobID = job.JobID,
-            .Outcome = New VelratoServiceJobOutcome() With {
+            .Outcome = New SilaServiceJobOutcome() With {
                 .Success = True,
                 .ResultCode = If(job.ResultCode, 0),
                 .ResultText = job.ResultText,
@@ -162,11 +162,11 @@ Public NotInheritable Class VelratoServiceJobClient
         }
     End Function
 
-    Private Shared Function ServiceFailedFromRow(job As VelratoServiceJob) As VelratoServiceJobRunResult
-        Return New VelratoServiceJobRunResult() With {
+    Private Shared Function ServiceFailedFromRow(job As VelratoServiceJob) As SilaServiceJobRunResult
+        Return New SilaServiceJobRunResult() With {
             .RanOn = "service",
             .JobID = job.JobID,
-            .Outcome = New VelratoServiceJobOutcome() With {
+            .Outcome = New SilaServiceJobOutcome() With {
                 .Success = False,
                 .ResultCode = If(job.ResultCode, 1),
                 .ResultText = If(String.IsNullOrEmpty(job.ResultText), "فشلت المهمة على الجهاز الرئيسي.", job.ResultText),
@@ -175,11 +175,11 @@ Public NotInheritable Class VelratoServiceJobClient
         }
     End Function
 
-    Private Shared Function ServiceFailed(jobId As Long, text As String) As VelratoServiceJobRunResult
-        Return New VelratoServiceJobRunResult() With {
+    Private Shared Function ServiceFailed(jobId As Long, text As String) As SilaServiceJobRunResult
+        Return New SilaServiceJobRunResult() With {
             .RanOn = "service",
             .JobID = jobId,
-            .Outcome = New VelratoServiceJobOutcome() With {
+            .Outcome = New SilaServiceJobOutcome() With {
                 .Success = False,
                 .ResultCode = 1,
                 .ResultText = text
@@ -189,9 +189,9 @@ Public NotInheritable Class VelratoServiceJobClient
 
     Public Shared Async Function RunAsync(companyConnectionString As String, kind As String, scopeKey As String,
                                           payload As String, requestedByUser As Long?,
-                                          localAction As Func(Of VelratoServiceJobOutcome),
+                                          localAction As Func(Of SilaServiceJobOutcome),
                                           Optional progress As IProgress(Of String) = Nothing) _
-                 As System.Threading.Tasks.Task(Of VelratoServiceJobRunResult)
+                 As System.Threading.Tasks.Task(Of SilaServiceJobRunResult)
 
         ' Local runs report JobID 0 and RanOn "local".
         If Not ShouldUseService(companyConnectionString, kind) Then
@@ -269,12 +269,12 @@ Public NotInheritable Class VelratoServiceJobClient
         Loop
     End Function
 
-    Private Shared Async Function RunLocal(localAction As Func(Of VelratoServiceJobOutcome)) _
-        As System.Threading.Tasks.Task(Of VelratoServiceJobRunResult)
+    Private Shared Async Function RunLocal(localAction As Func(Of SilaServiceJobOutcome)) _
+        As System.Threading.Tasks.Task(Of SilaServiceJobRunResult)
 
         ' An exception thrown by localAction propagates to the caller of RunAsync.
-        Dim outcome As VelratoServiceJobOutcome = Await Task.Run(localAction).ConfigureAwait(False)
-        Return New VelratoServiceJobRunResult() With {
+        Dim outcome As SilaServiceJobOutcome = Await Task.Run(localAction).ConfigureAwait(False)
+        Return New SilaServiceJobRunResult() With {
             .RanOn = "local",
             .JobID = 0,
             .Outcome = outcome

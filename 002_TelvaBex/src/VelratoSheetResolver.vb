@@ -14,10 +14,10 @@ Public NotInheritable Class VelratoSheetResolver
     Private Sub New()
     End Sub
 
-    Public Shared Function ResolveInvoiceDocumentKind(documentKind As String, userText As String, Optional logContext As VelratoAiLogContext = Nothing) As VelratoEntityResolutionResult
+    Public Shared Function ResolveInvoiceDocumentKind(documentKind As String, userText As String, Optional logContext As SilaAiLogContext = Nothing) As SilaEntityResolutionResult
         ' A null kind becomes an empty string, so the lookups below never see Nothing.
         Dim normalizedKind = If(documentKind, "").Trim().ToLowerInvariant()
-        Dim result As New VelratoEntityResolutionResult("document_type", normalizedKind)
+        Dim result As New SilaEntityResolutionResult("document_type", normalizedKind)
         Dim documentTypes = GetInvoiceDocumentTypesForKind(normalizedKind)
         Dim canonicalTable = GetInvoiceCanonicalTblNoName(normalizedKind)
         ' If the kind maps to neither document types nor a canonical table, the result stays
@@ -49,9 +49,9 @@ Public NotInheritable Class VelratoSheetResolver
         Return result
     End Function
 
-    Public Shared Function ResolveReceiptBookType(bookType As String, userText As String, Optional logContext As VelratoAiLogContext = Nothing) As VelratoEntityResolutionResult
+    Public Shared Function ResolveReceiptBookType(bookType As String, userText As String, Optional logContext As SilaAiLogContext = Nothing) As SilaEntityResolutionResult
         Dim normalizedType = If(bookType, "").Trim().ToLowerInvariant()
-        Dim result As New VelratoEntityResolutionResult("document_type", normalizedType)
+        Dim result As New SilaEntityResolutionResult("document_type", normalizedType)
         Dim canonicalTable = GetReceiptCanonicalTblNoName(normalizedType)
         If canonicalTable = "" Then
             result.Suggestions = SearchApproximateReceiptSheets(normalizedType, userText, logContext)
@@ -72,7 +72,7 @@ Public NotInheritable Class VelratoSheetResolver
         Return result
     End Function
 
-    Public Shared Function LookupById(sheetId As Integer, Optional logContext As VelratoAiLogContext = Nothing) As VelratoEntityRef
+    Public Shared Function LookupById(sheetId As Integer, Optional logContext As SilaAiLogContext = Nothing) As VelratoEntityRef
         ' Ids of zero or below are rejected without querying.
         If sheetId <= 0 Then Return Nothing
 
@@ -96,7 +96,7 @@ WHERE ISNULL(s.Del, 0) <> 1
         Return BuildEntity(dt.Rows(0), "picked")
     End Function
 
-    Public Shared Function GetInvoiceSheetOptions(documentKind As String, userText As String, Optional logContext As VelratoAiLogContext = Nothing) As List(Of VelratoSuggestionOption)
+    Public Shared Function GetInvoiceSheetOptions(documentKind As String, userText As String, Optional logContext As SilaAiLogContext = Nothing) As List(Of VelratoSuggestionOption)
         Dim normalizedKind = If(documentKind, "").Trim().ToLowerInvariant()
         Dim documentTypes = GetInvoiceDocumentTypesForKind(normalizedKind)
         Dim canonicalTable = GetInvoiceCanonicalTblNoName(normalizedKind)
@@ -116,7 +116,7 @@ WHERE ISNULL(s.Del, 0) <> 1
         Return options
     End Function
 
-    Public Shared Function GetReceiptSheetOptions(bookType As String, userText As String, Optional logContext As VelratoAiLogContext = Nothing) As List(Of VelratoSuggestionOption)
+    Public Shared Function GetReceiptSheetOptions(bookType As String, userText As String, Optional logContext As SilaAiLogContext = Nothing) As List(Of VelratoSuggestionOption)
         Dim options = SearchApproximateReceiptSheets(If(bookType, ""), If(userText, ""), logContext)
         ' Guards against a null list so callers always get a list.
         If options Is Nothing Then options = New List(Of VelratoSuggestionOption)()
@@ -124,11 +124,11 @@ WHERE ISNULL(s.Del, 0) <> 1
         Return options
     End Function
 
-    Private Shared Function SearchInvoiceSheetsByCanonicalTable(tblNoName As String, logContext As VelratoAiLogContext) As DataTable
+    Private Shared Function SearchInvoiceSheetsByCanonicalTable(tblNoName As String, logContext As SilaAiLogContext) As DataTable
         Return SearchSheetsByCanonicalTable(tblNoName, logContext)
     End Function
 
-    Private Shared Function SearchSelectableInvoiceSheets(logContext As VelratoAiLogContext) As DataTable
+    Private Shared Function SearchSelectableInvoiceSheets(logContext As SilaAiLogContext) As DataTable
         Return VelratoPermissionService.FilterSheetRows(VelratoSqlExecutor.ExecuteLookup(
             "SELECT TOP 50
   s.SheetID,
@@ -151,7 +151,7 @@ ORDER BY s.SheetName, s.SheetID",
         ), logContext)
     End Function
 
-    Private Shared Function SearchInvoiceSheetsByDocumentTypes(documentTypes As IEnumerable(Of Integer), logContext As VelratoAiLogContext) As DataTable
+    Private Shared Function SearchInvoiceSheetsByDocumentTypes(documentTypes As IEnumerable(Of Integer), logContext As SilaAiLogContext) As DataTable
         Dim cleaned As New List(Of Integer)()
         If documentTypes IsNot Nothing Then
             For Each documentType In documentTypes
@@ -183,7 +183,7 @@ ORDER BY " & VelratoDocumentTypeNames.DisplayOrderSql("s.DocumentType") & ", s.S
     ''' This returns at most 20 rows, unlike the 50 from the other lookups. Any canonical match
     ''' beyond that is never seen.
     ''' </summary>
-    Private Shared Function SearchSheetsByCanonicalTable(tblNoName As String, logContext As VelratoAiLogContext) As DataTable
+    Private Shared Function SearchSheetsByCanonicalTable(tblNoName As String, logContext As SilaAiLogContext) As DataTable
         Return VelratoPermissionService.FilterSheetRows(VelratoSqlExecutor.ExecuteLookup(
             "SELECT TOP 20
   s.SheetID,
@@ -203,7 +203,7 @@ ORDER BY s.SheetName, s.SheetID",
         ), logContext)
     End Function
 
-    Private Shared Function SearchApproximateReceiptSheets(bookType As String, userText As String, logContext As VelratoAiLogContext) As List(Of VelratoSuggestionOption)
+    Private Shared Function SearchApproximateReceiptSheets(bookType As String, userText As String, logContext As SilaAiLogContext) As List(Of VelratoSuggestionOption)
         Dim rows = VelratoSqlExecutor.ExecuteLookup(
             "SELECT TOP 50
   s.SheetID,
@@ -256,7 +256,7 @@ ORDER BY s.SheetName, s.SheetID",
         Return result
     End Function
 
-    Private Shared Function SearchApproximateInvoiceSheets(documentKind As String, userText As String, logContext As VelratoAiLogContext) As List(Of VelratoSuggestionOption)
+    Private Shared Function SearchApproximateInvoiceSheets(documentKind As String, userText As String, logContext As SilaAiLogContext) As List(Of VelratoSuggestionOption)
         Dim documentTypes = GetInvoiceDocumentTypesForKind(documentKind)
         Dim rows As DataTable
         If documentTypes.Count > 0 Then

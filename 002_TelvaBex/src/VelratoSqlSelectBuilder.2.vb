@@ -6,7 +6,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
 
     Private Shared Sub AddReceiptWelvezoColumns(selectExpressions As List(Of String),
                                                optionalJoins As List(Of String),
-                                               logContext As VelratoAiLogContext)
+                                               logContext As SilaAiLogContext)
         ' With either list missing, nothing is added.
         If selectExpressions Is Nothing OrElse optionalJoins Is Nothing Then Return
         If Not IsWelvezoFeatureEnabled() Then Return
@@ -141,12 +141,12 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Return False
     End Function
 
-    Public Shared Function BuildReceiptDetail(plan As VelratoQueryPlan, Optional logContext As VelratoAiLogContext = Nothing) As String
+    Public Shared Function BuildReceiptDetail(plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As String
         Dim conditions = VelratoSqlFilterBuilder.BuildReceiptsWhere(plan, "a")
         Return BuildReceiptDetailSql(conditions, plan, logContext)
     End Function
 
-    Public Shared Function BuildReceiptDetailForHeader(receiptId As Integer, documentTypeId As Integer, Optional logContext As VelratoAiLogContext = Nothing) As String
+    Public Shared Function BuildReceiptDetailForHeader(receiptId As Integer, documentTypeId As Integer, Optional logContext As SilaAiLogContext = Nothing) As String
         ' The ids are integers formatted with the invariant culture, so no quoting is needed. A
         ' NULL Del counts as not deleted.
         Dim conditions = New List(Of String) From {
@@ -158,7 +158,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Return BuildReceiptDetailSql(conditions, Nothing, logContext)
     End Function
 
-    Private Shared Function BuildReceiptDetailSql(conditions As List(Of String), plan As VelratoQueryPlan, Optional logContext As VelratoAiLogContext = Nothing) As String
+    Private Shared Function BuildReceiptDetailSql(conditions As List(Of String), plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As String
         If conditions Is Nothing Then conditions = New List(Of String)()
 
         Dim sql As New StringBuilder()
@@ -218,7 +218,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Return sql.ToString().Trim()
     End Function
 
-    Public Shared Function BuildReceiptDetailBatchIndex(plan As VelratoQueryPlan, Optional logContext As VelratoAiLogContext = Nothing) As String
+    Public Shared Function BuildReceiptDetailBatchIndex(plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As String
         Dim conditions = VelratoSqlFilterBuilder.BuildReceiptsWhere(plan, "a")
 
         Dim sql As New StringBuilder()
@@ -246,7 +246,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Return sql.ToString().Trim()
     End Function
 
-    Public Shared Function BuildInvoiceMovementReport(plan As VelratoQueryPlan, Optional logContext As VelratoAiLogContext = Nothing) As String
+    Public Shared Function BuildInvoiceMovementReport(plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As String
         Dim conditions = VelratoSqlFilterBuilder.BuildInvoiceMovementWhere(plan, "a", "s", logContext)
         ' Profit columns require both the plan asking for them and the current user being allowed
         ' to see cost and profit.
@@ -259,12 +259,12 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Return BuildInvoiceMovementData(plan, conditions, includeProfit, hasSpecificDocumentScope)
     End Function
 
-    Public Shared Function BuildSalesInvoiceProfitReport(plan As VelratoQueryPlan, Optional logContext As VelratoAiLogContext = Nothing) As String
+    Public Shared Function BuildSalesInvoiceProfitReport(plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As String
         Dim conditions = BuildSalesInvoiceProfitWhere(plan, logContext)
         Return BuildSalesInvoiceProfitData(plan, conditions)
     End Function
 
-    Friend Shared Function BuildInvoiceMovementData(plan As VelratoQueryPlan, conditions As List(Of String), includeProfit As Boolean, hasSpecificDocumentScope As Boolean) As String
+    Friend Shared Function BuildInvoiceMovementData(plan As SilaQueryPlan, conditions As List(Of String), includeProfit As Boolean, hasSpecificDocumentScope As Boolean) As String
         Dim resolvedColumns = ResolveInvoiceMovementColumns(plan, includeProfit)
         Dim selectExpressions As New List(Of String)()
 
@@ -298,7 +298,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Return sql.ToString().Trim()
     End Function
 
-    Friend Shared Function BuildSalesInvoiceProfitData(plan As VelratoQueryPlan, conditions As List(Of String)) As String
+    Friend Shared Function BuildSalesInvoiceProfitData(plan As SilaQueryPlan, conditions As List(Of String)) As String
         Dim resolvedColumns = ResolveSalesInvoiceProfitColumns(plan)
         Dim selectExpressions As New List(Of String)()
 
@@ -348,7 +348,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Return sql.ToString().Trim()
     End Function
 
-    Private Shared Function BuildSalesInvoiceProfitWhere(plan As VelratoQueryPlan, logContext As VelratoAiLogContext) As List(Of String)
+    Private Shared Function BuildSalesInvoiceProfitWhere(plan As SilaQueryPlan, logContext As SilaAiLogContext) As List(Of String)
         Dim conditions As New List(Of String) From {
             "ISNULL(a.Del, 0) <> 1",
             "ISNULL(a.DocumentWait, 1) <> 1",

@@ -6,7 +6,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
     Private Sub New()
     End Sub
 
-    Public Shared Function BuildSalesLines(plan As VelratoQueryPlan) As String
+    Public Shared Function BuildSalesLines(plan As SilaQueryPlan) As String
         Dim where = VelratoSqlFilterBuilder.BuildViewFatoraWhere(plan, "v")
         Dim documentDateSql = VelratoSchemaCatalog.GetViewFatoraDocumentDateExpression("v")
         Dim fatoraIdSql = VelratoSchemaCatalog.GetViewFatoraExpression("v", "fatora_id")
@@ -31,7 +31,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Return sql.ToString().TrimEnd()
     End Function
 
-    Public Shared Function BuildItemMaster(plan As VelratoQueryPlan, Optional logContext As VelratoAiLogContext = Nothing) As String
+    Public Shared Function BuildItemMaster(plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As String
         Dim where = VelratoSqlFilterBuilder.BuildItemMasterWhere(plan, "i")
         Dim withCost = VelratoBusinessRules.WantsCost(plan) AndAlso VelratoPermissionService.CanViewCostAndProfit(logContext)
         Dim measure = If(plan.Measure, "").Trim().ToLowerInvariant()
@@ -66,7 +66,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Return ApplyCurrentStock(itemSql, plan, logContext)
     End Function
 
-    Public Shared Function BuildInventoryValueReport(plan As VelratoQueryPlan, Optional logContext As VelratoAiLogContext = Nothing) As String
+    Public Shared Function BuildInventoryValueReport(plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As String
         Dim basisExpr = BuildInventoryValueBasisExpression(ResolveInventoryValueReportBasis(plan))
         Dim useSlahiaSource = ShouldUseInventoryValueSlahiaSource(plan)
         Dim sourceConditions = BuildInventoryValueSourceConditions(plan, useSlahiaSource)
@@ -145,7 +145,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Return sql.ToString().TrimEnd()
     End Function
 
-    Public Shared Function BuildItemMovement(plan As VelratoQueryPlan) As String
+    Public Shared Function BuildItemMovement(plan As SilaQueryPlan) As String
         If String.Equals(VelratoSqlFilterBuilder.GetFilterValue(plan, "inventory_movement_mode"), "grouped", StringComparison.OrdinalIgnoreCase) Then
             Return BuildGroupedItemMovement(plan)
         End If
@@ -157,7 +157,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Return BuildItemMovementData(plan, conditions, includeCost)
     End Function
 
-    Friend Shared Function BuildItemMovementData(plan As VelratoQueryPlan, conditions As List(Of String), includeCost As Boolean) As String
+    Friend Shared Function BuildItemMovementData(plan As SilaQueryPlan, conditions As List(Of String), includeCost As Boolean) As String
         Dim sql As New StringBuilder()
         sql.AppendLine(VelratoReportOutputPolicy.BuildSelectPrefix(plan, 50))
         sql.AppendLine("  CAST(f.DocumentDate AS date) AS MovementDate,")
@@ -197,13 +197,13 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Return sql.ToString().TrimEnd()
     End Function
 
-    Private Shared Function BuildGroupedItemMovement(plan As VelratoQueryPlan) As String
+    Private Shared Function BuildGroupedItemMovement(plan As SilaQueryPlan) As String
         Dim conditions = VelratoSqlFilterBuilder.BuildItemMovementWhere(plan, "f", "h", "i", "s")
         Dim includeCost = VelratoPermissionService.CanViewCostAndProfit(Nothing) AndAlso VelratoBusinessRules.WantsCost(plan)
         Return BuildGroupedItemMovementData(plan, conditions, includeCost)
     End Function
 
-    Friend Shared Function BuildGroupedItemMovementData(plan As VelratoQueryPlan, conditions As List(Of String), includeCost As Boolean) As String
+    Friend Shared Function BuildGroupedItemMovementData(plan As SilaQueryPlan, conditions As List(Of String), includeCost As Boolean) As String
         Dim qtyIncomingSql = "CAST(ISNULL(h.KmiaShra, 0) AS DECIMAL(28,6))"
         Dim qtyOutgoingSql = "CAST(ISNULL(h.KmiaPay, 0) AS DECIMAL(28,6))"
         Dim valueIncomingSql = "CASE WHEN ISNULL(h.KmiaShra,0)>0 THEN ROUND(h.Sum*h.CurrSarf,4) ELSE 0 END"
@@ -234,7 +234,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Return sql.ToString().TrimEnd()
     End Function
 
-    Public Shared Function BuildInventoryAnalytics(plan As VelratoQueryPlan, Optional logContext As VelratoAiLogContext = Nothing) As String
+    Public Shared Function BuildInventoryAnalytics(plan As SilaQueryPlan, Optional logContext As SilaAiLogContext = Nothing) As String
         Dim measure = If(plan Is Nothing, "", If(plan.Measure, "")).Trim().ToLowerInvariant()
         Dim includeProfit = String.Equals(measure, "item_profitability", StringComparison.OrdinalIgnoreCase) AndAlso VelratoPermissionService.CanViewCostAndProfit(logContext)
         Dim signedQtySql = "CASE WHEN s.DocumentType=3 THEN -ISNULL(h.Kmia,0) ELSE ISNULL(h.Kmia,0) END"
@@ -306,7 +306,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Return ApplyCurrentStock(sql.ToString().TrimEnd(), plan, logContext)
     End Function
 
-    Friend Shared Function SelectedInventoryStore(plan As VelratoQueryPlan) As Long
+    Friend Shared Function SelectedInventoryStore(plan As SilaQueryPlan) As Long
         If plan IsNot Nothing AndAlso plan.Entities IsNot Nothing AndAlso
            plan.Entities.Store IsNot Nothing AndAlso plan.Entities.Store.Id.HasValue Then
             Return plan.Entities.Store.Id.Value
@@ -319,7 +319,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         Return 0
     End Function
 
-    Private Shared Function ApplyCurrentStock(sql As String, plan As VelratoQueryPlan, log As VelratoAiLogContext) As String
+    Private Shared Function ApplyCurrentStock(sql As String, plan As SilaQueryPlan, log As SilaAiLogContext) As String
         If Not Regex.IsMatch(sql, "\bi\.ItemMelsavel\b", RegexOptions.IgnoreCase) Then Return sql
         Dim scope = VelratoAiFinancialReadPolicy.CurrentStockScope(log, "si.StoreID", SelectedInventoryStore(plan))
         Dim inline = "(SELECT CAST(ISNULL(SUM(ISNULL(si.StoreMelsavel,0)),0) AS decimal(38,3)) FROM dbo.TblStoreItem si " &
@@ -335,7 +335,7 @@ Partial Public NotInheritable Class VelratoSqlSelectBuilder
         conditions.Add("CAST(" & dateExpression & " AS date) BETWEEN CAST(N'" & range.From.Trim().Replace("'", "''") & "' AS date) AND CAST(N'" & range.To.Trim().Replace("'", "''") & "' AS date)")
     End Sub
 
-    Private Shared Sub ApplyInventoryAnalyticsMeasureFilters(conditions As List(Of String), plan As VelratoQueryPlan, measure As String)
+    Private Shared Sub ApplyInventoryAnalyticsMeasureFilters(conditions As List(Of String), plan As SilaQueryPlan, measure As String)
         If conditions Is Nothing Then Return
         Select Case If(measure, "").Trim().ToLowerInvariant()
             Case "most_sold_items"

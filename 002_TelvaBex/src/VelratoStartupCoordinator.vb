@@ -34,7 +34,7 @@ Public NotInheritable Class VelratoStartupCoordinator
     ''' <summary>
     ''' Carries a confirmed stop from a background refresh to the UI handler.
     ''' </summary>
-    Private Shared ReadOnly _confirmedStop As New VelratoConfirmedStopLatch(Of VelratoLicenseRefreshResult)()
+    Private Shared ReadOnly _confirmedStop As New VelratoConfirmedStopLatch(Of SilaLicenseRefreshResult)()
 
     Private Sub New()
     End Sub
@@ -328,7 +328,7 @@ Public NotInheritable Class VelratoStartupCoordinator
                          ' A queue or cancel that arrives before this task starts makes it skip
                          ' the online call entirely.
                          If refreshCancellation.IsCancellationRequested Then Return
-                         Dim refreshResult = VelratoActivationRuntime.TryRefreshLicenseOnline(VelratoLicenseRefreshMode.Startup, 6, licenseWork)
+                         Dim refreshResult = VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Startup, 6, licenseWork)
                          If Not VelratoActivationRuntime.ShouldStopApplication(refreshResult) Then Return
                          ' Any later queue or cancel increments the generation, so an older task's
                          ' stop result is dropped here and cannot revoke newer work.
@@ -366,7 +366,7 @@ Public NotInheritable Class VelratoStartupCoordinator
     ''' authoritative stop or no later authoritative result exists. A newer authoritative answer
     ''' supersedes it.
     ''' </summary>
-    Private Shared Function ConfirmedStopStillAuthoritative(candidate As VelratoLicenseRefreshResult) As Boolean
+    Private Shared Function ConfirmedStopStillAuthoritative(candidate As SilaLicenseRefreshResult) As Boolean
         If Not VelratoActivationRuntime.ShouldStopApplication(candidate) Then Return False
         If VelratoActivationRuntime.IsCurrentAuthoritativeStop(candidate) Then Return True
         Dim current = VelratoActivationRuntime.LastRefreshResult
@@ -433,7 +433,7 @@ Public NotInheritable Class VelratoStartupCoordinator
                                                      selectedRegistryKey As String,
                                                      Optional automatic As Boolean = False,
                                                      Optional prepareCompanyConnectionAsync As Func(Of Task) = Nothing,
-                                                     Optional localProfile As VelratoBranchLocalProfile = Nothing) As Task(Of Boolean)
+                                                     Optional localProfile As SilaBranchLocalProfile = Nothing) As Task(Of Boolean)
         ' A second open while a startup or return is running is refused before any state changes.
         If companyForm Is Nothing OrElse companyForm.IsDisposed OrElse IsCoordinatedStartup Then Return localProfile Is Nothing
         _isBusy = True
@@ -635,14 +635,14 @@ Public NotInheritable Class VelratoStartupCoordinator
                                                          applyConnection As Func(Of Task),
                                                          silentPassword As String,
                                                          Optional toLocal As Boolean = True,
-                                                         Optional localProfile As VelratoBranchLocalProfile = Nothing) As Task(Of Boolean)
+                                                         Optional localProfile As SilaBranchLocalProfile = Nothing) As Task(Of Boolean)
         ' Reset on every call, so callers read only this switch's outcome.
         LastSwitchMissingIdentity = False
         ' Also refused while a return to selection is running.
         If mainForm Is Nothing OrElse mainForm.IsDisposed OrElse _isBusy OrElse _returningToSelection Then Return False
         _isBusy = True
         ' The copy in use now is where a failed move to the online company returns.
-        Dim previousCopy As VelratoBranchLocalProfile = VelratoConnectionSettings.LocalCopy
+        Dim previousCopy As SilaBranchLocalProfile = VelratoConnectionSettings.LocalCopy
         Dim rollbackPassword As String = Nothing
         Dim reachedRuntimeHandoff = False
         Dim stage = "التحقق من هوية الشركة"
@@ -850,7 +850,7 @@ Public NotInheritable Class VelratoStartupCoordinator
         End If
         ' Any pending activation replacement is resumed before the first local licence read below.
         Await Task.Run(Function() VelratoActivationRuntime.ResumePendingActivationReplacement())
-        Dim licenseResult As VelratoLocalLicenseInitializationResult
+        Dim licenseResult As SilaLocalLicenseInitializationResult
         If VelratoConnectionSettings.LocalCopyActive Then
             licenseResult = Await Task.Run(Function() VelratoActivationRuntime.EnsureLocalLicenseInitialized(False, Nothing, False))
         Else
@@ -910,7 +910,7 @@ Public NotInheritable Class VelratoStartupCoordinator
         ' A clock fault that the centre confirms online gets one more local try.
         If licenseResult.Status <> VelratoLocalLicenseInitializationStatus.Ready AndAlso
            licenseResult.IsTransient AndAlso IsClockReason(licenseResult.ReasonCode) AndAlso
-           VelratoActivationRuntime.TryRefreshLicenseOnline(VelratoLicenseRefreshMode.Startup, 8, Nothing).AuthorityKind = VelratoLicenseRefreshAuthorityKind.Authoritative Then
+           VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Startup, 8, Nothing).AuthorityKind = VelratoLicenseRefreshAuthorityKind.Authoritative Then
             ' The online call happens only when the three earlier conditions hold, because AndAlso
             ' short-circuits.
             Dim tamperRetry = VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False)
@@ -943,7 +943,7 @@ Public NotInheritable Class VelratoStartupCoordinator
            licenseResult.Status = VelratoLocalLicenseInitializationStatus.DeviceVerificationRequired Then
             ' One online refresh is made. Only an authoritative answer followed by a Ready local
             ' read accepts the licence.
-            Dim refreshResult = VelratoActivationRuntime.TryRefreshLicenseOnline(VelratoLicenseRefreshMode.Startup, 8, Nothing)
+            Dim refreshResult = VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Startup, 8, Nothing)
             If refreshResult.AuthorityKind = VelratoLicenseRefreshAuthorityKind.Authoritative AndAlso
                VelratoActivationRuntime.EnsureLocalLicenseInitialized(True, Nothing, False).Status = VelratoLocalLicenseInitializationStatus.Ready Then
                 Return True
@@ -980,7 +980,7 @@ Public NotInheritable Class VelratoStartupCoordinator
 
     ' Checks whether this machine holds a valid branch grant for the open
     ' company. The check runs off the UI thread; any failure counts as no grant.
-    Private Shared Async Function TryBranchGrantAtStartup() As Task(Of VelratoOfflineLicenceDecision)
+    Private Shared Async Function TryBranchGrantAtStartup() As Task(Of SilaOfflineLicenceDecision)
         Dim company As String = String.Empty
         Dim machineHash As String = String.Empty
         Try
@@ -994,7 +994,7 @@ Public NotInheritable Class VelratoStartupCoordinator
         ' Without a company name or a machine hash, no database is touched and the result is no
         ' grant.
         If String.IsNullOrWhiteSpace(company) OrElse machineHash.Length = 0 Then Return Nothing
-        Dim decision = Await Task.Run(Function() As VelratoOfflineLicenceDecision
+        Dim decision = Await Task.Run(Function() As SilaOfflineLicenceDecision
                                           Try
                                               Dim connectionString As String = Nothing
                                               Try
@@ -1143,7 +1143,7 @@ Public NotInheritable Class VelratoStartupCoordinator
     End Sub
 
     Private Shared Async Sub HandleConfirmedStopOnUi(mainForm As FrmMain,
-                                                     refreshResult As VelratoLicenseRefreshResult,
+                                                     refreshResult As SilaLicenseRefreshResult,
                                                      generation As Integer)
         If mainForm Is Nothing OrElse mainForm.IsDisposed Then Return
         ' When the latch yields no stop that is still authoritative, nothing is done.

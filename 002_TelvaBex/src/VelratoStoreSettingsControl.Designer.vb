@@ -29,26 +29,26 @@ Partial Class VelratoStoreSettingsControl
         statusLine = New LabelControl() With {.Name = "StoreStatus"}
         VelratoStoreChrome.ConfigureStatus(statusLine, "StoreStatus", "")
 
-        commandBar = New VelratoStoreCommandBar() With {.Name = "StoreCommands"}
-        setupButton = New VelratoStoreCommand(VelratoStoreAction.Setup, False)
-        saveButton = New VelratoStoreCommand(VelratoStoreAction.SaveSettings, False)
-        healthButton = New VelratoStoreCommand(VelratoStoreAction.Health, False)
-        ordersButton = New VelratoStoreCommand(VelratoStoreAction.Orders, False)
-        bulkButton = New VelratoStoreCommand(VelratoStoreAction.Bulk, False)
-        moreButton = New VelratoStoreCommand(VelratoStoreAction.More, False)
+        commandBar = New SilaStoreCommandBar() With {.Name = "StoreCommands"}
+        setupButton = New SilaStoreCommand(VelratoStoreAction.Setup, False)
+        saveButton = New SilaStoreCommand(VelratoStoreAction.SaveSettings, False)
+        healthButton = New SilaStoreCommand(VelratoStoreAction.Health, False)
+        ordersButton = New SilaStoreCommand(VelratoStoreAction.Orders, False)
+        bulkButton = New SilaStoreCommand(VelratoStoreAction.Bulk, False)
+        moreButton = New SilaStoreCommand(VelratoStoreAction.More, False)
         commandBar.Controls.AddRange({moreButton, bulkButton, ordersButton, healthButton, saveButton, setupButton})
 
         menuComponents = New Container()
         menuManager = New BarManager(menuComponents) With {.Form = Me, .RightToLeft = DevExpress.Utils.DefaultBoolean.True}
         moreMenu = New PopupMenu(menuComponents) With {.Manager = menuManager}
-        policiesItem = New VelratoStoreMenuItem(VelratoStoreAction.Policies)
-        sqlAccountItem = New VelratoStoreMenuItem(VelratoStoreAction.SqlAccount)
-        retryItem = New VelratoStoreMenuItem(VelratoStoreAction.Retry)
-        syncItem = New VelratoStoreMenuItem(VelratoStoreAction.Sync)
-        importItem = New VelratoStoreMenuItem(VelratoStoreAction.Import)
-        upgradeItem = New VelratoStoreMenuItem(VelratoStoreAction.Upgrade)
-        logItem = New VelratoStoreMenuItem(VelratoStoreAction.Log)
-        helpItem = New VelratoStoreMenuItem(VelratoStoreAction.Help)
+        policiesItem = New SilaStoreMenuItem(VelratoStoreAction.Policies)
+        sqlAccountItem = New SilaStoreMenuItem(VelratoStoreAction.SqlAccount)
+        retryItem = New SilaStoreMenuItem(VelratoStoreAction.Retry)
+        syncItem = New SilaStoreMenuItem(VelratoStoreAction.Sync)
+        importItem = New SilaStoreMenuItem(VelratoStoreAction.Import)
+        upgradeItem = New SilaStoreMenuItem(VelratoStoreAction.Upgrade)
+        logItem = New SilaStoreMenuItem(VelratoStoreAction.Log)
+        helpItem = New SilaStoreMenuItem(VelratoStoreAction.Help)
         menuManager.Items.AddRange({policiesItem, sqlAccountItem, retryItem, syncItem, importItem, upgradeItem, logItem, helpItem})
         moreMenu.AddItems({policiesItem, sqlAccountItem, retryItem, syncItem, importItem, upgradeItem, logItem, helpItem})
         moreMenu.ItemLinks(2).BeginGroup = True : moreMenu.ItemLinks(4).BeginGroup = True : moreMenu.ItemLinks(6).BeginGroup = True
@@ -81,17 +81,17 @@ Partial Class VelratoStoreSettingsControl
         VelratoStoreChrome.ConfigureGroup(salesGroup, "StoreSalesGroup", "الدفاتر والمخزن والحساب والأسعار الافتراضية", pairWidths)
         Dim salesGrid = New TableLayoutPanel()
         VelratoStoreChrome.ConfigurePairs(salesGrid, "StoreSalesGrid", 2, 165, pairWidths)
-        store = New VelratoStoreChoice() With {.Name = "StoreWarehouse"}
+        store = New SilaStoreChoice() With {.Name = "StoreWarehouse"}
         VelratoStoreChrome.PlaceField(salesGrid, "مخزن المتجر :", store, 0, 0, 1)
-        sales = New VelratoStoreChoice() With {.Name = "StoreSalesBook"}
+        sales = New SilaStoreChoice() With {.Name = "StoreSalesBook"}
         VelratoStoreChrome.PlaceField(salesGrid, "دفتر المبيعات :", sales, 1, 0, 1)
-        preliminary = New VelratoStoreChoice() With {.Name = "StorePreliminaryBook"}
+        preliminary = New SilaStoreChoice() With {.Name = "StorePreliminaryBook"}
         VelratoStoreChrome.PlaceField(salesGrid, "دفتر المبدئيات :", preliminary, 0, 1, 1)
         account = New VelratoStoreLookup() With {.Name = "StoreGuestAccount"}
         VelratoStoreChrome.PlaceField(salesGrid, "حساب ضيف المتجر :", account, 1, 1, 1)
-        guest = New VelratoStorePriceChoice(False) With {.Name = "StoreGuestPrice"}
+        guest = New SilaStorePriceChoice(False) With {.Name = "StoreGuestPrice"}
         VelratoStoreChrome.PlaceField(salesGrid, "سعر الضيف الافتراضي :", guest, 0, 2, 1)
-        member = New VelratoStorePriceChoice(False) With {.Name = "StoreMemberPrice"}
+        member = New SilaStorePriceChoice(False) With {.Name = "StoreMemberPrice"}
         VelratoStoreChrome.PlaceField(salesGrid, "سعر المسجل الافتراضي :", member, 1, 2, 1)
         shipping = New VelratoStoreLookup() With {.Name = "StoreShippingItem", .IsItem = True}
         VelratoStoreChrome.PlaceField(salesGrid, "صنف رسوم الشحن :", shipping, 0, 3, 1)
@@ -112,23 +112,23 @@ Partial Class VelratoStoreSettingsControl
     Friend statusLine As LabelControl
     Friend connectionGroup As GroupControl
     Friend salesGroup As GroupControl
-    Friend commandBar As VelratoStoreCommandBar
-    Friend saveButton As VelratoStoreCommand
-    Friend ordersButton As VelratoStoreCommand
-    Friend bulkButton As VelratoStoreCommand
-    Friend moreButton As VelratoStoreCommand
-    Friend setupButton As VelratoStoreCommand
-    Friend healthButton As VelratoStoreCommand
+    Friend commandBar As SilaStoreCommandBar
+    Friend saveButton As SilaStoreCommand
+    Friend ordersButton As SilaStoreCommand
+    Friend bulkButton As SilaStoreCommand
+    Friend moreButton As SilaStoreCommand
+    Friend setupButton As SilaStoreCommand
+    Friend healthButton As SilaStoreCommand
     Friend moreMenu As PopupMenu
     Private menuManager As BarManager
-    Friend policiesItem As VelratoStoreMenuItem
-    Friend retryItem As VelratoStoreMenuItem
-    Friend syncItem As VelratoStoreMenuItem
-    Friend importItem As VelratoStoreMenuItem
-    Friend upgradeItem As VelratoStoreMenuItem
-    Friend sqlAccountItem As VelratoStoreMenuItem
-    Friend logItem As VelratoStoreMenuItem
-    Friend helpItem As VelratoStoreMenuItem
+    Friend policiesItem As SilaStoreMenuItem
+    Friend retryItem As SilaStoreMenuItem
+    Friend syncItem As SilaStoreMenuItem
+    Friend importItem As SilaStoreMenuItem
+    Friend upgradeItem As SilaStoreMenuItem
+    Friend sqlAccountItem As SilaStoreMenuItem
+    Friend logItem As SilaStoreMenuItem
+    Friend helpItem As SilaStoreMenuItem
     Private menuComponents As IContainer
     Friend integrationEnabled As ToggleSwitch
     Friend bootstrap As ToggleSwitch
@@ -136,7 +136,7 @@ Partial Class VelratoStoreSettingsControl
     Friend endpoint As TextEdit
     Friend key As TextEdit
     Friend secret As TextEdit
-    Friend store, preliminary, sales As VelratoStoreChoice
+    Friend store, preliminary, sales As SilaStoreChoice
     Friend account, shipping As VelratoStoreLookup
-    Friend guest, member As VelratoStorePriceChoice
+    Friend guest, member As SilaStorePriceChoice
 End Class

@@ -172,7 +172,7 @@ Public Class VelratoStoreSettingsControl
         Build()
     End Sub
 
-    Private Sub BindLookup(editor As VelratoStoreChoice, sql As String, icon As Integer)
+    Private Sub BindLookup(editor As SilaStoreChoice, sql As String, icon As Integer)
         editor.Properties.Items.Clear()
         For Each row As DataRow In repo.Read(sql).Rows
             ' CStr and CLng throw on a NULL Name or ID.

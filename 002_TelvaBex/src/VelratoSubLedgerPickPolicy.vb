@@ -39,7 +39,7 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
     ''' no controls and is listed in DeniedTypes.</summary>
     Public Shared Function Decide(ByVal enabled As Boolean, ByVal companyMode As Integer,
                                   ByVal groupMode As Integer,
-                                  ByVal controls As IList(Of VelratoSubLedgerControl),
+                                  ByVal controls As IList(Of SilaSubLedgerControl),
                                   ByVal callerConditional As String,
                                   ByVal canPick As Func(Of String, Boolean)) As VelratoSubLedgerPickScope
         Dim scope As New VelratoSubLedgerPickScope()
@@ -80,16 +80,16 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
     Public Shared Function DecideFor(ByVal role As VelratoSubLedgerPickRole, ByVal typeHint As String,
                                      ByVal enabled As Boolean, ByVal companyMode As Integer,
                                      ByVal groupMode As Integer,
-                                     ByVal controls As IList(Of VelratoSubLedgerControl),
+                                     ByVal controls As IList(Of SilaSubLedgerControl),
                                      ByVal callerConditional As String,
                                      ByVal canPick As Func(Of String, Boolean),
-                                     Optional ByVal implicitControls As IList(Of VelratoSubLedgerControl) = Nothing) As VelratoSubLedgerPickScope
+                                     Optional ByVal implicitControls As IList(Of SilaSubLedgerControl) = Nothing) As VelratoSubLedgerPickScope
         If role = VelratoSubLedgerPickRole.Auto Then
             Return Decide(enabled, companyMode, groupMode, controls, callerConditional, canPick)
         End If
 
         Dim referencedIds = ReferencedAccountIds(callerConditional)
-        Dim eligibleImplicitControls As New List(Of VelratoSubLedgerControl)()
+        Dim eligibleImplicitControls As New List(Of SilaSubLedgerControl)()
         ' Implicit controls are considered only when at least one referenced id is not a
         ' registered control.
         If enabled AndAlso Not controls Is Nothing AndAlso referencedIds.Count > 0 _
@@ -114,7 +114,7 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
 
         Dim effectiveGroupMode = VelratoSubLedgerSettings.NormalizeMode(groupMode)
 
-        Dim relevantControls As IEnumerable(Of VelratoSubLedgerControl) = controls
+        Dim relevantControls As IEnumerable(Of SilaSubLedgerControl) = controls
         If role = VelratoSubLedgerPickRole.Party Then
             ' A Party role is always a party lookup, even when no referenced id is registered.
             ' In that case relevantControls is empty and only implicit controls are offered.
@@ -159,9 +159,9 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
     End Function
 
     Private Shared Sub AddPermitted(ByVal scope As VelratoSubLedgerPickScope,
-                                    ByVal candidates As IEnumerable(Of VelratoSubLedgerControl),
+                                    ByVal candidates As IEnumerable(Of SilaSubLedgerControl),
                                     ByVal canPick As Func(Of String, Boolean))
-        For Each ctrl As VelratoSubLedgerControl In candidates
+        For Each ctrl As SilaSubLedgerControl In candidates
             ' Unavailable types are skipped silently. They are not listed in DeniedTypes, so
             ' they never trigger the permission notice.
             If Not VelratoSubLedgerControlService.IsPartyTypeAvailable(ctrl.PartyType) Then Continue For
@@ -219,9 +219,9 @@ Public NotInheritable Class VelratoSubLedgerPickPolicy
     ''' referenced for a non-Auto role.
     ''' </summary>
     Private NotInheritable Class ResolveInputs
-        Public Settings As VelratoSubLedgerCompanySettings
-        Public Controls As List(Of VelratoSubLedgerControl)
-        Public Implicit As List(Of VelratoSubLedgerControl)
+        Public Settings As SilaSubLedgerCompanySettings
+        Public Controls As List(Of SilaSubLedgerControl)
+        Public Implicit As List(Of SilaSubLedgerControl)
     End Class
 
     Private Shared ReadOnly ResolvedLock As New Object()

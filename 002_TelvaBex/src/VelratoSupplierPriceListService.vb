@@ -104,7 +104,7 @@ Public NotInheritable Class VelratoSupplierPriceListService
     ''' Returns an empty string when valid, otherwise the first failing message. A price of 0 is
     ''' allowed.
     ''' </summary>
-    Public Shared Function Validate(entry As VelratoSupplierPriceEntry) As String
+    Public Shared Function Validate(entry As SilaSupplierPriceEntry) As String
         If entry Is Nothing Then Return "لا توجد بيانات للحفظ."
         If entry.SupplierTreeID <= 0 Then Return "اختر المورد."
         If entry.ItemID <= 0 Then Return "اختر الصنف."
@@ -115,7 +115,7 @@ Public NotInheritable Class VelratoSupplierPriceListService
         Return String.Empty
     End Function
 
-    Public Shared Function Save(connectionString As String, entry As VelratoSupplierPriceEntry, actor As Long) As Long
+    Public Shared Function Save(connectionString As String, entry As SilaSupplierPriceEntry, actor As Long) As Long
         Dim validation As String = Validate(entry)
         If validation <> String.Empty Then Throw New ArgumentException(validation)
         Using connection As New SqlConnection(connectionString)

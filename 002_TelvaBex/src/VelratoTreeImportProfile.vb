@@ -8,7 +8,7 @@ Imports System.Globalization
 ''' لحظة الحفظ ويلتزم بالترقيم وبصلاحيات مراكز التكلفة.
 ''' </summary>
 Public NotInheritable Class VelratoTreeImportProfile
-    Inherits VelratoImportProfile
+    Inherits SilaImportProfile
 
     ''' <summary>أقصى مستوى: مماثل لقيد النظام نفسه.</summary>
     Public Const MaximumLevel As Long = 10
@@ -19,29 +19,29 @@ Public NotInheritable Class VelratoTreeImportProfile
     ''' </summary>
     Private Shared ReadOnly ColumnList As IList(Of VelratoImportColumnDefinition) =
         New List(Of VelratoImportColumnDefinition) From {
-            New VelratoImportColumnDefinition("TreeName", "اسم الحساب", VelratoImportColumnType.Text, True,
+            New VelratoImportColumnDefinition("TreeName", "اسم الحساب", SilaImportColumnType.Text, True,
                 New String() {"الاسم", "اسم العميل", "اسم المورد", "Account Name", "Name"}) With {.Width = 220},
-            New VelratoImportColumnDefinition("MobileNo", "رقم الهاتف", VelratoImportColumnType.Text, False,
+            New VelratoImportColumnDefinition("MobileNo", "رقم الهاتف", SilaImportColumnType.Text, False,
                 New String() {"الهاتف", "الجوال", "رقم الجوال", "موبايل", "Mobile", "Phone"}),
-            New VelratoImportColumnDefinition("ContCode", "رمز الدولة", VelratoImportColumnType.Text, False,
+            New VelratoImportColumnDefinition("ContCode", "رمز الدولة", SilaImportColumnType.Text, False,
                 New String() {"مفتاح الدولة", "Country Code"}),
-            New VelratoImportColumnDefinition("TreeAddress", "العنوان", VelratoImportColumnType.Text, False,
+            New VelratoImportColumnDefinition("TreeAddress", "العنوان", SilaImportColumnType.Text, False,
                 New String() {"Address"}),
-            New VelratoImportColumnDefinition("TreeGroup", "المجموعة", VelratoImportColumnType.Text, False,
+            New VelratoImportColumnDefinition("TreeGroup", "المجموعة", SilaImportColumnType.Text, False,
                 New String() {"مجموعة العملاء", "Group"}),
-            New VelratoImportColumnDefinition("TreeCost", "مركز التكلفة", VelratoImportColumnType.Text, False,
+            New VelratoImportColumnDefinition("TreeCost", "مركز التكلفة", SilaImportColumnType.Text, False,
                 New String() {"TreeCostID", "Cost Center"}),
-            New VelratoImportColumnDefinition("MelsavelFirstMa", "رصيد أول المدة - مدين", VelratoImportColumnType.Decimal, False,
+            New VelratoImportColumnDefinition("MelsavelFirstMa", "رصيد أول المدة - مدين", SilaImportColumnType.Decimal, False,
                 New String() {"رصيد أول المدة مدين", "مدين", "Debit"}) With {.SummarySum = True, .Width = 130},
-            New VelratoImportColumnDefinition("MelsavelFirstDa", "رصيد أول المدة - دائن", VelratoImportColumnType.Decimal, False,
+            New VelratoImportColumnDefinition("MelsavelFirstDa", "رصيد أول المدة - دائن", SilaImportColumnType.Decimal, False,
                 New String() {"رصيد أول المدة دائن", "دائن", "Credit"}) With {.SummarySum = True, .Width = 130},
-            New VelratoImportColumnDefinition("TreeNote", "ملاحظات", VelratoImportColumnType.Text, False,
+            New VelratoImportColumnDefinition("TreeNote", "ملاحظات", SilaImportColumnType.Text, False,
                 New String() {"ملاحظة", "Note"}),
-            New VelratoImportColumnDefinition("TreeDetails", "بيانات إضافية", VelratoImportColumnType.Text, False,
+            New VelratoImportColumnDefinition("TreeDetails", "بيانات إضافية", SilaImportColumnType.Text, False,
                 New String() {"بيانات اضافة", "بيانات اضافية", "تفاصيل"}),
-            New VelratoImportColumnDefinition("TreeNum", "رقم الحساب", VelratoImportColumnType.Text, False,
+            New VelratoImportColumnDefinition("TreeNum", "رقم الحساب", SilaImportColumnType.Text, False,
                 New String() {"Account Number", "Account No"}),
-            New VelratoImportColumnDefinition("ParentAccount", "الحساب الرئيسي", VelratoImportColumnType.Text, False,
+            New VelratoImportColumnDefinition("ParentAccount", "الحساب الرئيسي", SilaImportColumnType.Text, False,
                 New String() {"الحساب الأب", "رقم الحساب الرئيسي", "Parent Account"}) With {.Width = 180},
             VelratoImportColumnDefinition.IgnoredColumn("TreeNumDoted", New String() {"الرقم المنقط"}),
             VelratoImportColumnDefinition.IgnoredColumn("TreeType", New String() {"نوع الحساب"})
@@ -71,7 +71,7 @@ Public NotInheritable Class VelratoTreeImportProfile
         End Get
     End Property
 
-    Public Overrides Sub ValidateRow(ByVal row As VelratoImportRow, ByVal context As VelratoImportHostContext)
+    Public Overrides Sub ValidateRow(ByVal row As SilaImportRow, ByVal context As VelratoImportHostContext)
         MyBase.ValidateRow(row, context)
 
         ' رصيد أول المدة يوضع في جانب واحد فقط: مدين أو دائن.
@@ -85,11 +85,11 @@ Public NotInheritable Class VelratoTreeImportProfile
         If row.GetText("ContCode").Length > 10 Then row.AddError("ContCode", "رمز الدولة لا يتجاوز 10 خانات.")
     End Sub
 
-    Public Overrides Sub ValidateBatch(ByVal rows As IList(Of VelratoImportRow), ByVal context As VelratoImportHostContext)
+    Public Overrides Sub ValidateBatch(ByVal rows As IList(Of SilaImportRow), ByVal context As VelratoImportHostContext)
         ' Names are compared by normalized key. The first occurrence keeps its row number, and
         ' later ones only warn.
         Dim seen As New Dictionary(Of String, Integer)(StringComparer.Ordinal)
-        For Each row As VelratoImportRow In rows
+        For Each row As SilaImportRow In rows
             Dim key As String = VelratoImportTextNormalizer.KeyOf(row.GetText("TreeName"))
             ' Rows with an empty name take no part in the duplicate check.
             If key = "" Then Continue For
@@ -107,8 +107,8 @@ Public NotInheritable Class VelratoTreeImportProfile
         Return VelratoImportColumnSniffer.Sniff(cells, roles)
     End Function
 
-    Public Overrides Function ResolveLookups(ByVal rows As IList(Of VelratoImportRow), ByVal context As VelratoImportHostContext) _
-        As VelratoImportLookupPreview
+    Public Overrides Function ResolveLookups(ByVal rows As IList(Of SilaImportRow), ByVal context As VelratoImportHostContext) _
+        As SilaImportLookupPreview
         ' The preview uses its own connection and no transaction. Its findings are advisory,
         ' and Save repeats the checks that matter.
         Using connection As New SqlConnection(context.ConnectionString)
@@ -123,7 +123,7 @@ Public NotInheritable Class VelratoTreeImportProfile
             Dim numberSeen As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
             Dim costCenters As List(Of Tuple(Of Long, String)) = LoadCostCenters(connection, Nothing)
 
-            For Each row As VelratoImportRow In rows
+            For Each row As SilaImportRow In rows
                 Dim parentId As Long = context.TreeParentID
                 If row.HasValue("ParentAccount") Then
                     Dim resolution As VelratoImportAccountResolution = lookup.Resolve(row.GetText("ParentAccount"), "", 0L)
@@ -207,25 +207,25 @@ Public NotInheritable Class VelratoTreeImportProfile
             Next
         End Using
         ' The preview object is empty. All findings are carried on the rows themselves.
-        Return New VelratoImportLookupPreview()
+        Return New SilaImportLookupPreview()
     End Function
 
-    Public Overrides Function SaveAsync(ByVal request As VelratoImportSaveRequest) As Task(Of VelratoImportSaveResult)
+    Public Overrides Function SaveAsync(ByVal request As SilaImportSaveRequest) As Task(Of SilaImportSaveResult)
         ' Save runs on a thread-pool thread. The token is not passed to Task.Run; it is only
         ' observed before commit.
         Return Task.Run(Function() Save(request))
     End Function
 
-    Private Function Save(ByVal request As VelratoImportSaveRequest) As VelratoImportSaveResult
-        Dim pending As VelratoImportSaveResult = VelratoImportProfile.RequirePreviewConfirmation(request)
+    Private Function Save(ByVal request As SilaImportSaveRequest) As SilaImportSaveResult
+        Dim pending As SilaImportSaveResult = SilaImportProfile.RequirePreviewConfirmation(request)
         If pending IsNot Nothing Then Return pending
 
         Dim context As VelratoImportHostContext = request.Context
         ' Rows with errors are left out silently instead of failing the batch. Warning rows
         ' are saved.
-        Dim candidates As List(Of VelratoImportRow) = request.Rows _
+        Dim candidates As List(Of SilaImportRow) = request.Rows _
             .Where(Function(r) r.Status = VelratoImportRowStatus.Valid OrElse r.Status = VelratoImportRowStatus.Warning).ToList()
-        Dim result As New VelratoImportSaveResult()
+        Dim result As New SilaImportSaveResult()
 
         Using connection As New SqlConnection(context.ConnectionString)
             connection.Open()
@@ -233,7 +233,7 @@ Public NotInheritable Class VelratoTreeImportProfile
             ' rolls back every earlier insert. Lookups from the preview are re-checked here
             ' because the ledger may have changed since.
             Using transaction As SqlTransaction = connection.BeginTransaction(IsolationLevel.Serializable)
-                Dim current As VelratoImportRow = Nothing
+                Dim current As SilaImportRow = Nothing
                 Try
                     ' The numbering lock must be held before the lookup is loaded and any
                     ' number is computed. Otherwise two imports holding this lock could read
@@ -262,7 +262,7 @@ Public NotInheritable Class VelratoTreeImportProfile
 
                         Dim parentNum As String = If(parent Is Nothing, "", parent.TreeNum)
                         Dim candidate As String = VelratoImportValueParser.NormalizeDigits(current.GetText("TreeNum"))
-                        Dim number As VelratoTreeNumbering.Result
+                        Dim number As SilaTreeNumbering.Result
                         ' KeepNumber from the preview is only a hint. The number is re-checked
                         ' against the parent and against TblTree at save time, because another
                         ' user may have taken it since. If any check fails, a computed number
@@ -270,7 +270,7 @@ Public NotInheritable Class VelratoTreeImportProfile
                         If current.GetResolvedId("KeepNumber") = 1 AndAlso lookup.CanKeepNumber(candidate, parent) AndAlso
                                Not NumberExists(connection, transaction, candidate) Then
                             ' نأخذ رقم الحساب كما هو لأنه يبدأ برقم الأب وغير مستعمل لحظة الحفظ.
-                            number = New VelratoTreeNumbering.Result() With {
+                            number = New SilaTreeNumbering.Result() With {
                                 .TreeNum = candidate,
                                 .TreeNumDoted = If(parentNum = "", candidate, parentNum + "-" + candidate.Substring(parentNum.Length))
                             }
@@ -328,7 +328,7 @@ Public NotInheritable Class VelratoTreeImportProfile
                     ' current is still Nothing if the failure happened before the first row,
                     ' for example at the lock, column or lookup step. The message then names
                     ' no row.
-                    Dim failure As VelratoImportSaveResult = VelratoImportSaveResult.Fail(
+                    Dim failure As SilaImportSaveResult = SilaImportSaveResult.Fail(
                         If(current Is Nothing, "", "صف " + current.RowNo.ToString(CultureInfo.InvariantCulture) + ": ") +
                         ex.Message + " — لم يحفظ أي حساب.")
                     If current IsNot Nothing Then
@@ -391,8 +391,8 @@ Public NotInheritable Class VelratoTreeImportProfile
     ''' الرقم التالي مشتقاً من الحساب الرئيسي، متجاوزاً الأرقام المستعملة.
     ''' </summary>
     Friend Shared Function NextNumberFor(ByVal connection As SqlConnection, ByVal transaction As SqlTransaction,
-                                         ByVal parentID As Long, ByVal parentNum As String, ByVal numberingMode As Long) As VelratoTreeNumbering.Result
-        Return VelratoTreeNumbering.ComputeNextFreeNumber(connection, transaction, parentID, parentNum)
+                                         ByVal parentID As Long, ByVal parentNum As String, ByVal numberingMode As Long) As SilaTreeNumbering.Result
+        Return SilaTreeNumbering.ComputeNextFreeNumber(connection, transaction, parentID, parentNum)
     End Function
 
     Friend Shared Function IsValidNumber(ByVal treeNum As String) As Boolean
@@ -441,9 +441,9 @@ Public NotInheritable Class VelratoTreeImportProfile
     ''' </summary>
     Friend Shared Function InsertAccountCore(ByVal connection As SqlConnection, ByVal transaction As SqlTransaction,
                                              ByVal columns As HashSet(Of String), ByVal parentID As Long, ByVal level As Long,
-                                             ByVal number As VelratoTreeNumbering.Result, ByVal treeName As String, ByVal treeType As String,
+                                             ByVal number As SilaTreeNumbering.Result, ByVal treeName As String, ByVal treeType As String,
                                              ByVal sysCurrID As Long, ByVal saveUser As Long,
-                                             ByVal row As VelratoImportRow, ByVal costID As Long) As Long
+                                             ByVal row As SilaImportRow, ByVal costID As Long) As Long
         ' With no row, the text fields become "" and the amounts become 0.
         Dim text = Function(ByVal field As String) If(row Is Nothing, "", row.GetText(field))
         Dim amount = Function(ByVal field As String) If(row Is Nothing, 0D, Math.Abs(row.GetDecimal(field, 0D)))

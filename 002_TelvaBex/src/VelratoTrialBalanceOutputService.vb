@@ -27,7 +27,7 @@ Friend NotInheritable Class VelratoTrialBalanceOutputService
     ''' <summary>
     ''' إنشاء تقرير من نسخة محكمة لا تتغير بعد اكتمال التحميل.
     ''' </summary>
-    Public Shared Function CreateReport(output As VelratoTrialBalanceOutput) As RptMezanAlmoraja
+    Public Shared Function CreateReport(output As SilaTrialBalanceOutput) As RptMezanAlmoraja
         ' Validation runs before the report is created, so bad input never allocates a report that
         ' would need disposing.
         ValidateSnapshot(output)
@@ -37,7 +37,7 @@ Friend NotInheritable Class VelratoTrialBalanceOutputService
         ' caller owns the report and must dispose it.
         Try
             Dim rows As DataTable = output.Rows
-            Dim request As VelratoTrialBalanceRequest = output.Request
+            Dim request As SilaTrialBalanceRequest = output.Request
 
             ' This renames the snapshot's own table so it matches DataMember below.
             rows.TableName = "MyDT"
@@ -81,7 +81,7 @@ Friend NotInheritable Class VelratoTrialBalanceOutputService
     ''' <summary>
     ''' تصدير الصفحة الرئيسية تفصيلياً، والمجموعات ثانوياً حتى عند طباعة عمود المجموعات فقط.
     ''' </summary>
-    Public Shared Sub ExportExcel(output As VelratoTrialBalanceOutput, path As String)
+    Public Shared Sub ExportExcel(output As SilaTrialBalanceOutput, path As String)
         ' Both checks run before the SpreadsheetControl is created, so invalid input never creates
         ' the control.
         ValidateSnapshot(output)
@@ -114,13 +114,13 @@ Friend NotInheritable Class VelratoTrialBalanceOutputService
     ''' <summary>
     ''' كتابة الميزان في ورقة من اليمين لليسار، مع تجميد صفوف العناوين فوق البيانات خلال التمرير.
     ''' </summary>
-    Private Shared Sub WriteSheet(sheet As Worksheet, rows As DataTable, output As VelratoTrialBalanceOutput, title As String)
+    Private Shared Sub WriteSheet(sheet As Worksheet, rows As DataTable, output As SilaTrialBalanceOutput, title As String)
         ' Rows 0-3 hold the title lines, row 4 is blank, rows 5-6 are headers, and data starts at
         ' row 7. For example, 3 rows fill rows 7-9 and the total goes in row 10. With no rows,
         ' lastRow is 6, which is a header row.
         Dim lastRow As Integer = 7 + rows.Rows.Count - 1
         Dim totalRow As Integer = 7 + rows.Rows.Count
-        Dim request As VelratoTrialBalanceRequest = output.Request
+        Dim request As SilaTrialBalanceRequest = output.Request
         Dim totals As Dictionary(Of String, Decimal) = output.Totals
 
         ' Covers the title down to the total row. It is also used as the print range.
@@ -249,7 +249,7 @@ Friend NotInheritable Class VelratoTrialBalanceOutputService
         sheet(rowIndex, 0).Value = If(text, String.Empty)
     End Sub
 
-    Private Shared Function ScopeCaption(output As VelratoTrialBalanceOutput) As String
+    Private Shared Function ScopeCaption(output As SilaTrialBalanceOutput) As String
         Dim text As String = Convert.ToString(output.ScopeText)
         text &= vbCrLf & "عدد الحسابات المشمولة: " & output.AccountCount.ToString(CultureInfo.InvariantCulture) &
             "  |  وقت تحميل البيانات: " & output.LoadedAt.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
@@ -264,7 +264,7 @@ Friend NotInheritable Class VelratoTrialBalanceOutputService
         Return text.Trim()
     End Function
 
-    Private Shared Function TitleCaption(output As VelratoTrialBalanceOutput) As String
+    Private Shared Function TitleCaption(output As SilaTrialBalanceOutput) As String
         Return If(output.IsPartial, "ميزان مراجعة جزئي", "ميزان المراجعة")
     End Function
 
@@ -286,10 +286,10 @@ Friend NotInheritable Class VelratoTrialBalanceOutputService
     ''' Checks the names of every column and total key that the writers index, so they cannot fail
     ''' on a missing name. Values are not checked.
     ''' </summary>
-    Private Shared Sub ValidateSnapshot(output As VelratoTrialBalanceOutput)
+    Private Shared Sub ValidateSnapshot(output As SilaTrialBalanceOutput)
         If output Is Nothing Then Throw New ArgumentNullException(NameOf(output))
 
-        Dim request As VelratoTrialBalanceRequest = output.Request
+        Dim request As SilaTrialBalanceRequest = output.Request
         Dim rows As DataTable = output.Rows
         Dim groups As DataTable = output.Groups
         Dim totals As Dictionary(Of String, Decimal) = output.Totals

@@ -346,7 +346,7 @@ Friend NotInheritable Class VelratoVoucherLineReceiptPrint
     End Function
 
     Private Shared Sub ApplyReceiptBranchBalanceOutputPolicyWithFallback(report As DevExpress.XtraReports.UI.XtraReport,
-                                                                         balance As VelratoScopedAccountBalanceResult,
+                                                                         balance As SilaScopedAccountBalanceResult,
                                                                          currencyName As String,
                                                                          hideBalance As Boolean,
                                                                          fallbackAmount As Nullable(Of Decimal))

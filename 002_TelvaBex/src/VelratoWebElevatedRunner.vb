@@ -33,7 +33,7 @@ Friend NotInheritable Class VelratoWebElevatedRunner
     ''' مع وسائط الخطوات المطلوبة فقط.</summary>
     Public Shared Function BuildArguments(script As String, resultFile As String,
             setupPath As String, setupLog As String,
-            startServices As Boolean, provision As VelratoWebProvisionRequest,
+            startServices As Boolean, provision As SilaWebProvisionRequest,
             tlsHost As String, tunnelHost As String, tunnelTokenFile As String) As String
         Dim args As New StringBuilder("-NoProfile -ExecutionPolicy Bypass -File " & VelratoWebLocalServer.Quote(script) & " -ResultFile " & VelratoWebLocalServer.Quote(resultFile))
         ' -SetupLog is passed only together with -SetupPath.
@@ -68,15 +68,15 @@ Friend NotInheritable Class VelratoWebElevatedRunner
     ''' <summary>ينفّذ خطوات <paramref name="plan"/> بصلاحية المسؤول، ويستعمل <paramref name="connectionString"/>
     ''' و<paramref name="companyName"/> لربط الشركة، ثم يسجّل ما اكتمل ويُرجع أول فشل إن وُجد.</summary>
     Public Shared Function Run(plan As VelratoWebElevatedPlan, prepared As VelratoWebServerPrepared,
-            connectionString As String, companyName As String) As VelratoWebOneClickAnswer
-        Dim answer As New VelratoWebOneClickAnswer With {.Ok = True}
+            connectionString As String, companyName As String) As SilaWebOneClickAnswer
+        Dim answer As New SilaWebOneClickAnswer With {.Ok = True}
         ' An absent or empty plan returns Ok without starting PowerShell.
         If plan Is Nothing OrElse plan.IsEmpty Then Return answer
         Dim script = ScriptPath()
         If Not File.Exists(script) Then Return Fail(answer, "ملف Run-VelratoWebElevated.ps1 غير موجود بجانب سيلا. ثبّت سيلا من ملف التثبيت الأحدث.", "")
         ' A new GUID per run keeps each run's result file separate.
         Dim resultFile = Path.Combine(Path.GetTempPath(), "silaweb-elevated-" & Guid.NewGuid().ToString("N") & ".txt")
-        Dim provision As VelratoWebProvisionRequest = Nothing
+        Dim provision As SilaWebProvisionRequest = Nothing
         Dim exitCode As Integer = -1
         Try
             If plan.ProvisionCompany Then provision = VelratoWebLocalServer.PrepareProvision(connectionString, companyName)
@@ -167,7 +167,7 @@ Friend NotInheritable Class VelratoWebElevatedRunner
         End Try
     End Function
 
-    Private Shared Function Fail(answer As VelratoWebOneClickAnswer, message As String, stepName As String) As VelratoWebOneClickAnswer
+    Private Shared Function Fail(answer As SilaWebOneClickAnswer, message As String, stepName As String) As SilaWebOneClickAnswer
         answer.Ok = False
         answer.Message = message
         answer.Code = stepName

@@ -9,27 +9,27 @@ Imports System.Threading
 ''' </summary>
 Public NotInheritable Class VelratoWebOneClick
     ''' <summary>Test seam for the host the session runs against.</summary>
-    Friend Shared TestHost As IVelratoWebOneClickHost
+    Friend Shared TestHost As ISilaWebOneClickHost
 
     ''' <summary>
     ''' Test seam for the live-server health the state read uses to spot a server that runs but cannot
     ''' reach its DB. Tests pin it; production leaves it null and the read takes the real health file.
     ''' </summary>
-    Friend Shared TestServerHealth As VelratoWebServerHealth
+    Friend Shared TestServerHealth As SilaWebServerHealth
 
     Private Sub New()
     End Sub
 
     ''' <summary>Live-server health for the repair read: the pinned test value when a test set one, else the real file.</summary>
-    Friend Shared Function ServerHealthNow() As VelratoWebServerHealth
+    Friend Shared Function ServerHealthNow() As SilaWebServerHealth
         ' A pinned test value wins over the real health file in both ReadState and Run.
         If TestServerHealth IsNot Nothing Then Return TestServerHealth
         Return VelratoWebLocalServer.ReadHealth()
     End Function
 
     ''' <summary>Where this company's web session stands, without changing anything — the dialog opens with it.</summary>
-    Public Shared Function ReadState(host As IVelratoWebOneClickHost) As VelratoWebOneClickOutcome
-        Dim result As New VelratoWebOneClickOutcome
+    Public Shared Function ReadState(host As ISilaWebOneClickHost) As SilaWebOneClickOutcome
+        Dim result As New SilaWebOneClickOutcome
         ' With neither a current contract nor web access enabled, this is a first-time company. A
         ' current contract that is merely disabled gets the "stopped" line below instead.
         If Not host.ContractCurrent() AndAlso Not host.IsEnabled() Then
@@ -101,8 +101,8 @@ Public NotInheritable Class VelratoWebOneClick
     End Function
 
     ''' <summary>Read the resulting state onto <paramref name="outcome"/>: address, secure or not, and the line a person reads.</summary>
-    Private Shared Sub Finish(host As IVelratoWebOneClickHost, outcome As VelratoWebOneClickOutcome,
-                              link As VelratoWebOneClickLink, warning As String)
+    Private Shared Sub Finish(host As ISilaWebOneClickHost, outcome As SilaWebOneClickOutcome,
+                              link As SilaWebOneClickLink, warning As String)
         ' The unified link won outright: it works inside the company and outside it alike.
         If link IsNot Nothing AndAlso link.Tunnel AndAlso link.Url <> "" Then
             outcome.Url = link.Url
@@ -161,11 +161,11 @@ Public NotInheritable Class VelratoWebOneClick
     Private Const MaxCloudSlugAttempts = 9
 
     ''' <summary>Run the whole session, reporting each step through <paramref name="progress"/>.</summary>
-    Public Shared Function Run(host As IVelratoWebOneClickHost,
+    Public Shared Function Run(host As ISilaWebOneClickHost,
                                preferredSlug As String,
-                               progress As Action(Of VelratoWebOneClickOutcome),
-                               token As CancellationToken) As VelratoWebOneClickOutcome
-        Dim result As New VelratoWebOneClickOutcome
+                               progress As Action(Of SilaWebOneClickOutcome),
+                               token As CancellationToken) As SilaWebOneClickOutcome
+        Dim result As New SilaWebOneClickOutcome
         Dim tunnelTokenFile As String = ""
         ' Every notification passes the same result instance, so the listener always sees the
         ' latest state, not a snapshot.
@@ -184,7 +184,7 @@ Public NotInheritable Class VelratoWebOneClick
                 item.Detail = If(detail, "")
                 changed()
             End Sub
-        Dim stop_ As Func(Of VelratoWebOneClickStep, String, Boolean, VelratoWebOneClickOutcome) =
+        Dim stop_ As Func(Of VelratoWebOneClickStep, String, Boolean, SilaWebOneClickOutcome) =
             Function(item, message, needsUser)
                 ' Marks the current step failed, logs it to the web events and returns the shared
                 ' result. Steps after it are never added.
@@ -196,7 +196,7 @@ Public NotInheritable Class VelratoWebOneClick
                 changed()
                 Return result
             End Function
-        Dim cancelled As Func(Of VelratoWebOneClickOutcome) =
+        Dim cancelled As Func(Of SilaWebOneClickOutcome) =
             Function()
                 result.Cancelled = True
                 result.Running = False
@@ -332,7 +332,7 @@ Public NotInheritable Class VelratoWebOneClick
             If token.IsCancellationRequested() Then Return cancelled()
             ' One link inside the company and outside it: the relay tunnel is prepared before the
             ' administrator's grant so it can be applied in the same press.
-            Dim tunnel As VelratoWebOneClickTunnel = If(secure.Host <> "" AndAlso Not secure.Tunnel, host.PrepareTunnel(), Nothing)
+            Dim tunnel As SilaWebOneClickTunnel = If(secure.Host <> "" AndAlso Not secure.Tunnel, host.PrepareTunnel(), Nothing)
             If tunnel IsNot Nothing Then
                 ' Captured in the outer variable so the Finally block can discard the token file,
                 ' even when a later step stops or cancels the run.
@@ -447,10 +447,10 @@ Public NotInheritable Class VelratoWebOneClick
     ''' Register the company's cloud address from the slug the user typed, else from the automatic suggestion;
     ''' only the suggestion is retried with further candidates when the name is taken.
     ''' </summary>
-    Private Shared Function RegisterOnlineWithSlug(host As IVelratoWebOneClickHost, preferredSlug As String) As VelratoWebOneClickAnswer
+    Private Shared Function RegisterOnlineWithSlug(host As ISilaWebOneClickHost, preferredSlug As String) As SilaWebOneClickAnswer
         Dim typed = Not String.IsNullOrWhiteSpace(preferredSlug)
         Dim baseSlug = If(typed, preferredSlug.Trim().ToLowerInvariant(), host.AutoSlug())
-        Dim result As New VelratoWebOneClickAnswer With {.Message = "تعذر اختيار اسم للرابط."}
+        Dim result As New SilaWebOneClickAnswer With {.Message = "تعذر اختيار اسم للرابط."}
         ' A typed slug gets exactly one try. The automatic one is tried as up to 9 candidates
         ' derived from the same base.
         Dim attempts = If(typed, 1, MaxCloudSlugAttempts)
@@ -464,7 +464,7 @@ Public NotInheritable Class VelratoWebOneClick
     End Function
 
     ''' <summary>The line shown when another device is the main one: the directions to it when its name is known, the refusal otherwise.</summary>
-    Private Shared Function MainDeviceLine(host As IVelratoWebOneClickHost, refusal As String) As String
+    Private Shared Function MainDeviceLine(host As ISilaWebOneClickHost, refusal As String) As String
         Dim main = host.MainDeviceName()
         If main <> "" Then
             Return "هذا الجهاز ليس الجهاز الرئيسي لهذه الشركة. شغّل سيلا ويب من الجهاز الرئيسي «" & main & "»؛ هنا تختار من يدخل من الويب فقط."
@@ -490,16 +490,16 @@ End Class
 
 ''' <summary>Live host of the session: the company database through its repository and this machine's server.</summary>
 Friend NotInheritable Class VelratoWebOneClickHost
-    Implements IVelratoWebOneClickHost
+    Implements ISilaWebOneClickHost
 
-    Private ReadOnly repo As VelratoWebRepository
+    Private ReadOnly repo As SilaWebRepository
     Private ReadOnly companyName As String
     Private ReadOnly database As String
     Private ReadOnly dataSource As String
-    Private mainDevice As VelratoWebMainDeviceView
+    Private mainDevice As SilaWebMainDeviceView
     Private prepared As VelratoWebServerPrepared
 
-    Public Sub New(repository As VelratoWebRepository, company As String)
+    Public Sub New(repository As SilaWebRepository, company As String)
         repo = repository
         ' A null company becomes empty so later string use does not fail on it.
         companyName = If(company, "")
@@ -510,54 +510,54 @@ Friend NotInheritable Class VelratoWebOneClickHost
         dataSource = builder.DataSource
     End Sub
 
-    Public Function IsCloud() As Boolean Implements IVelratoWebOneClickHost.IsCloud
+    Public Function IsCloud() As Boolean Implements ISilaWebOneClickHost.IsCloud
         Return VelratoWebSecureLink.IsCloudCompany()
     End Function
 
-    Public Function ContractCurrent() As Boolean Implements IVelratoWebOneClickHost.ContractCurrent
+    Public Function ContractCurrent() As Boolean Implements ISilaWebOneClickHost.ContractCurrent
         If Not repo.IsInstalled() Then Return False
         ' Current only when the installed contract hash matches the embedded one. When nothing is
         ' installed this returns early without reading a hash.
         Return Not VelratoWebContractUpkeep.NeedsUpdate(True, repo.InstalledContractHash(), VelratoWebContractUpkeep.EmbeddedHash)
     End Function
 
-    Public Sub InstallContract() Implements IVelratoWebOneClickHost.InstallContract
+    Public Sub InstallContract() Implements ISilaWebOneClickHost.InstallContract
         repo.Install(Nothing)
     End Sub
 
-    Public Function IsEnabled() As Boolean Implements IVelratoWebOneClickHost.IsEnabled
+    Public Function IsEnabled() As Boolean Implements ISilaWebOneClickHost.IsEnabled
         ' AndAlso keeps Settings from being read on a database where the web contract is not
         ' installed.
         Return repo.IsInstalled() AndAlso CBool(repo.Settings()("Enabled"))
     End Function
 
-    Public Sub Enable() Implements IVelratoWebOneClickHost.Enable
+    Public Sub Enable() Implements ISilaWebOneClickHost.Enable
         repo.EnableWeb()
     End Sub
 
-    Private Function MainView() As VelratoWebMainDeviceView
+    Private Function MainView() As SilaWebMainDeviceView
         If mainDevice Is Nothing Then
             mainDevice = VelratoWebMainDeviceGate.Read(repo.ConnectionString)
         End If
         Return mainDevice
     End Function
 
-    Public Function MainDeviceRefusal() As String Implements IVelratoWebOneClickHost.MainDeviceRefusal
+    Public Function MainDeviceRefusal() As String Implements ISilaWebOneClickHost.MainDeviceRefusal
         ' The cached view is cleared so every refusal check reads the gate afresh. MainDeviceName,
         ' called right after, then reuses that same read.
         mainDevice = Nothing
         Return MainView().Refusal
     End Function
 
-    Public Function MainDeviceName() As String Implements IVelratoWebOneClickHost.MainDeviceName
+    Public Function MainDeviceName() As String Implements ISilaWebOneClickHost.MainDeviceName
         Return MainView().MachineName
     End Function
 
-    Public Function ServerInstalled() As Boolean Implements IVelratoWebOneClickHost.ServerInstalled
+    Public Function ServerInstalled() As Boolean Implements ISilaWebOneClickHost.ServerInstalled
         Return VelratoWebLocalServer.Locate() IsNot Nothing
     End Function
 
-    Public Function PrepareServer(progress As Action(Of String), token As CancellationToken) As VelratoWebOneClickAnswer Implements IVelratoWebOneClickHost.PrepareServer
+    Public Function PrepareServer(progress As Action(Of String), token As CancellationToken) As SilaWebOneClickAnswer Implements ISilaWebOneClickHost.PrepareServer
         ' Any earlier package is released first so a second prepare does not leave the previous
         ' one undisposed.
         ReleasePrepared()
@@ -567,18 +567,18 @@ Friend NotInheritable Class VelratoWebOneClickHost
         If got.Ok AndAlso Not got.Current Then
             prepared = got
         End If
-        Return New VelratoWebOneClickAnswer With {
+        Return New SilaWebOneClickAnswer With {
             .Ok = got.Ok,
             .Message = got.Message,
             .NeedsUser = got.NeedsUser,
             .Code = If(got.Current, "current", "")}
     End Function
 
-    Public Function ServerRunning() As Boolean Implements IVelratoWebOneClickHost.ServerRunning
+    Public Function ServerRunning() As Boolean Implements ISilaWebOneClickHost.ServerRunning
         Return VelratoWebLocalServer.ReadStatus().Running
     End Function
 
-    Public Function ServerLinkState() As String Implements IVelratoWebOneClickHost.ServerLinkState
+    Public Function ServerLinkState() As String Implements ISilaWebOneClickHost.ServerLinkState
         Dim marker = VelratoWebProvisionMarker.Read()
         If marker Is Nothing Then Return VelratoWebOneClick.LinkMissing
         Select Case VelratoWebProvisionMarker.StateOf(marker.Database, marker.Server, database, dataSource)
@@ -594,14 +594,14 @@ Friend NotInheritable Class VelratoWebOneClickHost
         Return VelratoWebOneClick.LinkMissing
     End Function
 
-    Public Function SecureLink() As VelratoWebOneClickLink Implements IVelratoWebOneClickHost.SecureLink
+    Public Function SecureLink() As SilaWebOneClickLink Implements ISilaWebOneClickHost.SecureLink
         Dim status = VelratoWebSecureLink.Status()
         ' A status recorded for another database yields an empty link. The caller then treats the
         ' company as having no secure name. The comparison ignores case.
         If status.Database <> "" AndAlso Not String.Equals(status.Database, database, StringComparison.OrdinalIgnoreCase) Then
-            Return New VelratoWebOneClickLink()
+            Return New SilaWebOneClickLink()
         End If
-        Dim link As New VelratoWebOneClickLink With {
+        Dim link As New SilaWebOneClickLink With {
             .Host = If(status.IsSet, status.Host, ""),
             .Url = If(status.IsSet, status.PublicUrl, ""),
             .Tunnel = status.TunnelUrl <> "",
@@ -618,64 +618,64 @@ Friend NotInheritable Class VelratoWebOneClickHost
         Return link
     End Function
 
-    Public Function RenewSecureLink() As String Implements IVelratoWebOneClickHost.RenewSecureLink
+    Public Function RenewSecureLink() As String Implements ISilaWebOneClickHost.RenewSecureLink
         Dim renewed = VelratoWebSecureLink.RenewNow(repo.ConnectionString)
         If Not renewed.Ok Then Return renewed.Message
         Return ""
     End Function
 
-    Public Function RegisterSecureLink(slug As String, typed As Boolean) As VelratoWebOneClickAnswer Implements IVelratoWebOneClickHost.RegisterSecureLink
+    Public Function RegisterSecureLink(slug As String, typed As Boolean) As SilaWebOneClickAnswer Implements ISilaWebOneClickHost.RegisterSecureLink
         Dim registered = VelratoWebSecureLink.RegisterLan(slug, repo.ConnectionString, typed)
-        Return New VelratoWebOneClickAnswer With {.Ok = registered.Ok, .Message = registered.Message, .Code = registered.Code}
+        Return New SilaWebOneClickAnswer With {.Ok = registered.Ok, .Message = registered.Message, .Code = registered.Code}
     End Function
 
-    Public Function RunElevated(plan As VelratoWebElevatedPlan) As VelratoWebOneClickAnswer Implements IVelratoWebOneClickHost.RunElevated
+    Public Function RunElevated(plan As VelratoWebElevatedPlan) As SilaWebOneClickAnswer Implements ISilaWebOneClickHost.RunElevated
         ' prepared is Nothing when the server was already installed or the download was current.
         Return VelratoWebElevatedRunner.Run(plan, prepared, repo.ConnectionString, companyName)
     End Function
 
-    Public Function RepairWebLogin() As VelratoWebOneClickAnswer Implements IVelratoWebOneClickHost.RepairWebLogin
+    Public Function RepairWebLogin() As SilaWebOneClickAnswer Implements ISilaWebOneClickHost.RepairWebLogin
         Dim provisioned = VelratoWebLocalServer.ProvisionCompany(repo.ConnectionString, companyName)
-        Return New VelratoWebOneClickAnswer With {.Ok = provisioned.Ok, .Message = provisioned.Message, .Code = provisioned.Code, .NeedsUser = Not provisioned.Ok}
+        Return New SilaWebOneClickAnswer With {.Ok = provisioned.Ok, .Message = provisioned.Message, .Code = provisioned.Code, .NeedsUser = Not provisioned.Ok}
     End Function
 
-    Public Function PrepareTunnel() As VelratoWebOneClickTunnel Implements IVelratoWebOneClickHost.PrepareTunnel
+    Public Function PrepareTunnel() As SilaWebOneClickTunnel Implements ISilaWebOneClickHost.PrepareTunnel
         Dim ready = VelratoWebSecureLink.PrepareTunnelForOneClick()
         If ready Is Nothing Then Return Nothing
-        Return New VelratoWebOneClickTunnel With {.Host = ready.Host, .TokenFile = ready.TokenFile}
+        Return New SilaWebOneClickTunnel With {.Host = ready.Host, .TokenFile = ready.TokenFile}
     End Function
 
-    Public Function VerifyTunnel(budgetSeconds As Integer, progress As Action(Of Integer), token As CancellationToken) As Boolean Implements IVelratoWebOneClickHost.VerifyTunnel
+    Public Function VerifyTunnel(budgetSeconds As Integer, progress As Action(Of Integer), token As CancellationToken) As Boolean Implements ISilaWebOneClickHost.VerifyTunnel
         Return VelratoWebSecureLink.VerifyTunnel(TimeSpan.FromSeconds(budgetSeconds), progress, token)
     End Function
 
-    Public Function VerifySecureLink(budgetSeconds As Integer, progress As Action(Of Integer), token As CancellationToken) As VelratoWebOneClickAnswer Implements IVelratoWebOneClickHost.VerifySecureLink
+    Public Function VerifySecureLink(budgetSeconds As Integer, progress As Action(Of Integer), token As CancellationToken) As SilaWebOneClickAnswer Implements ISilaWebOneClickHost.VerifySecureLink
         Dim verified = VelratoWebSecureLink.VerifyPending(TimeSpan.FromSeconds(budgetSeconds), progress, token)
         ' Success also requires an empty code. An Ok answer carrying any code counts as not
         ' verified.
-        Return New VelratoWebOneClickAnswer With {.Ok = verified.Ok AndAlso verified.Code = "", .Message = verified.Message, .Code = verified.Code}
+        Return New SilaWebOneClickAnswer With {.Ok = verified.Ok AndAlso verified.Code = "", .Message = verified.Message, .Code = verified.Code}
     End Function
 
-    Public Function LanUrl() As String Implements IVelratoWebOneClickHost.LanUrl
+    Public Function LanUrl() As String Implements ISilaWebOneClickHost.LanUrl
         Return VelratoWebLocalServer.LanUrl(VelratoWebLocalServer.Locate())
     End Function
 
-    Public Function OnlineUrl() As String Implements IVelratoWebOneClickHost.OnlineUrl
+    Public Function OnlineUrl() As String Implements ISilaWebOneClickHost.OnlineUrl
         Dim status = VelratoWebSecureLink.Status()
         If Not status.IsSet Then Return ""
         Return status.Url
     End Function
 
-    Public Function RegisterOnline(slug As String) As VelratoWebOneClickAnswer Implements IVelratoWebOneClickHost.RegisterOnline
+    Public Function RegisterOnline(slug As String) As SilaWebOneClickAnswer Implements ISilaWebOneClickHost.RegisterOnline
         Dim provisioned = VelratoWebSecureLink.ProvisionOnline(slug)
-        Return New VelratoWebOneClickAnswer With {.Ok = provisioned.Ok, .Message = provisioned.Message, .Code = provisioned.Code, .NeedsUser = Not provisioned.Ok}
+        Return New SilaWebOneClickAnswer With {.Ok = provisioned.Ok, .Message = provisioned.Message, .Code = provisioned.Code, .NeedsUser = Not provisioned.Ok}
     End Function
 
-    Public Function AutoSlug() As String Implements IVelratoWebOneClickHost.AutoSlug
+    Public Function AutoSlug() As String Implements ISilaWebOneClickHost.AutoSlug
         Return VelratoWebSlug.FromCompany(companyName, database)
     End Function
 
-    Public Sub ReleasePrepared() Implements IVelratoWebOneClickHost.ReleasePrepared
+    Public Sub ReleasePrepared() Implements ISilaWebOneClickHost.ReleasePrepared
         ' Nulled after Dispose so a second call, such as the one from Run's Finally, does nothing.
         If prepared IsNot Nothing Then
             prepared.Dispose()

@@ -49,7 +49,7 @@ Partial Public NotInheritable Class VelratoWebPrints
         worker.Start()
         ' On timeout the worker is left running in the background and its result is dropped. The
         ' caller only gets WEB_PRINT_TIMEOUT.
-        If Not worker.Join(TimeSpan.FromSeconds(120)) Then Throw New VelratoWebRejection("WEB_PRINT_TIMEOUT", "")
+        If Not worker.Join(TimeSpan.FromSeconds(120)) Then Throw New SilaWebRejection("WEB_PRINT_TIMEOUT", "")
         ' res and err are read only after Join returns true, so the worker has finished writing
         ' them.
         If err IsNot Nothing Then err.Throw()
@@ -137,7 +137,7 @@ Partial Public NotInheritable Class VelratoWebPrints
             End Select
         Catch ex As Exception When TypeOf ex Is SqlException OrElse TypeOf ex Is InvalidCastException _
             OrElse TypeOf ex Is FormatException OrElse TypeOf ex Is ArgumentException _
-            OrElse TypeOf ex Is VelratoWebRejection OrElse TypeOf ex Is Newtonsoft.Json.JsonException
+            OrElse TypeOf ex Is SilaWebRejection OrElse TypeOf ex Is Newtonsoft.Json.JsonException
         End Try
         ' Unknown kinds return "". So do the listed SQL, cast, format, argument, rejection and
         ' JSON errors. Any other exception still propagates.
@@ -279,7 +279,7 @@ Partial Public NotInheritable Class VelratoWebPrints
                                          Optional deliveryNote As Boolean = False,
                                          Optional beforeExport As Action(Of DevExpress.XtraReports.UI.XtraReport) = Nothing) As Byte()
         Dim shd = FirstRow(cs, "SELECT * FROM dbo.TblSheet WHERE SheetID=@s", "@s", sheetId)
-        If shd Is Nothing Then Throw New VelratoWebRejection("WEB_PRINT_NOT_FOUND", "")
+        If shd Is Nothing Then Throw New SilaWebRejection("WEB_PRINT_NOT_FOUND", "")
         Dim formType As Long = Convert.ToInt64(Num(shd, "DocumentType"))
         ' الصلاحية: صلاحية الطباعة على مستوى المستند.
         DemandPrint(user, VelratoPermissionCatalog.DocumentPermissionKey(formType, "Print"))
@@ -312,7 +312,7 @@ Partial Public NotInheritable Class VelratoWebPrints
         ' Form type 10 prints only lines with a nonzero KmiaPay.
         Dim extraCondition As String = "AND (HideRow=0 OR HideRow IS NULL) " & If(formType = 10, " AND b.KmiaPay<>0", "")
         Dim tbl = Table(cs, VelratoFatoraPrintQueryBuilder.BuildFatoraPrintQuery("", documentId, sheetId, extraCondition, True))
-        If tbl.Rows.Count = 0 Then Throw New VelratoWebRejection("WEB_PRINT_NOT_FOUND", "")
+        If tbl.Rows.Count = 0 Then Throw New SilaWebRejection("WEB_PRINT_NOT_FOUND", "")
 
         rep.DataSource = tbl
         Dim snap0 = Snapshot(tbl, user.SysCurrName)

@@ -25,23 +25,23 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim fileName As String = Text(body, "file_name", ImportMaxDocumentRows, "file_name")
         Dim extension As String = Path.GetExtension(fileName).ToLowerInvariant()
         If fileName = "" OrElse Not VelratoImportFileReader.IsSupported(fileName) Then
-            Throw New VelratoWebRejection("WEB_SMART_IMPORT_FILE_TYPE", "file_name")
+            Throw New SilaWebRejection("WEB_SMART_IMPORT_FILE_TYPE", "file_name")
         End If
         Dim contentToken As JToken = body("content_base64")
         If contentToken Is Nothing OrElse contentToken.Type <> JTokenType.String Then
-            Throw New VelratoWebRejection("WEB_SMART_IMPORT_FILE_INVALID", "content_base64")
+            Throw New SilaWebRejection("WEB_SMART_IMPORT_FILE_INVALID", "content_base64")
         End If
         Dim base64Text As String = CType(contentToken, String)
-        If base64Text.Length = 0 Then Throw New VelratoWebRejection("WEB_SMART_IMPORT_FILE_INVALID", "content_base64")
+        If base64Text.Length = 0 Then Throw New SilaWebRejection("WEB_SMART_IMPORT_FILE_INVALID", "content_base64")
         ' The length is checked before decoding, so at most about 750,000 bytes are decoded
         ' (1,000,000 base64 characters × 3 / 4).
-        If base64Text.Length > ImportMaxBase64Chars Then Throw New VelratoWebRejection("WEB_SMART_IMPORT_FILE_TOO_LARGE", "content_base64")
+        If base64Text.Length > ImportMaxBase64Chars Then Throw New SilaWebRejection("WEB_SMART_IMPORT_FILE_TOO_LARGE", "content_base64")
 
         Dim buffer As Byte()
         Try
             buffer = Convert.FromBase64String(base64Text)
         Catch ex As FormatException
-            Throw New VelratoWebRejection("WEB_SMART_IMPORT_FILE_INVALID", "content_base64", ex)
+            Throw New SilaWebRejection("WEB_SMART_IMPORT_FILE_INVALID", "content_base64", ex)
         End Try
 
         Dim tempDirectory As String = Path.Combine(Path.GetTempPath(), "VelratoWebImport")
@@ -49,14 +49,14 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' Only the client's extension is reused; the name itself is a fresh GUID, so the client's
         ' file name never becomes part of the path.
         Dim tempPath As String = Path.Combine(tempDirectory, Guid.NewGuid().ToString("N") & extension)
-        Dim sheets As List(Of VelratoImportSheet)
+        Dim sheets As List(Of SilaImportSheet)
         Try
             File.WriteAllBytes(tempPath, buffer)
             sheets = VelratoImportFileReader.ReadWorkbook(tempPath)
-        Catch ex As VelratoWebRejection
+        Catch ex As SilaWebRejection
             Throw
         Catch ex As Exception
-            Throw New VelratoWebRejection("WEB_SMART_IMPORT_FILE_INVALID", "content_base64", ex)
+            Throw New SilaWebRejection("WEB_SMART_IMPORT_FILE_INVALID", "content_base64", ex)
         Finally
             ' Cleanup errors are swallowed so that a failed delete cannot replace the parse result
             ' or the original rejection.
@@ -67,13 +67,13 @@ Partial Public NotInheritable Class VelratoWebRequests
         End Try
 
         Dim sheetsJson As New JArray()
-        For Each sheet As VelratoImportSheet In sheets
+        For Each sheet As SilaImportSheet In sheets
             ' Fingerprint sheets are never returned. If only those remain, the file is rejected as
             ' empty.
             If sheet Is Nothing OrElse sheet.IsFingerprintSheet Then Continue For
             sheetsJson.Add(ImportSheetJson(sheet))
         Next
-        If sheetsJson.Count = 0 Then Throw New VelratoWebRejection("WEB_SMART_IMPORT_FILE_EMPTY", "content_base64")
+        If sheetsJson.Count = 0 Then Throw New SilaWebRejection("WEB_SMART_IMPORT_FILE_EMPTY", "content_base64")
         ' Parsing writes nothing to the database, and the temporary file is already gone by this
         ' point.
         Dim empty As New Outcome() With {.State = "done", .NoSideEffects = True, .ResultCode = "import.parse",
@@ -81,7 +81,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Return empty
     End Function
 
-    Private Shared Function ImportSheetJson(sheet As VelratoImportSheet) As JObject
+    Private Shared Function ImportSheetJson(sheet As SilaImportSheet) As JObject
         ' A value of -1 means no header row was found, and "headers" is then sent as an empty
         ' array.
         Dim headerIndex As Integer = -1
@@ -151,7 +151,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Catch
             licensed = False
         End Try
-        If Not licensed Then Throw New VelratoWebRejection("WEB_SMART_IMPORT_NOT_LICENSED", "kind")
+        If Not licensed Then Throw New SilaWebRejection("WEB_SMART_IMPORT_NOT_LICENSED", "kind")
     End Sub
 
     Private Shared Function ImportProfile(c As SqlConnection, tx As SqlTransaction, user As WebUser, body As JObject) As Outcome
@@ -184,11 +184,11 @@ Partial Public NotInheritable Class VelratoWebRequests
             .ResultJson = result.ToString(Formatting.None)}
     End Function
 
-    Private Shared Function ImportTypeName(type As VelratoImportColumnType) As String
-        If type = VelratoImportColumnType.Decimal Then Return "decimal"
-        If type = VelratoImportColumnType.Integer Then Return "integer"
-        If type = VelratoImportColumnType.Date Then Return "date"
-        If type = VelratoImportColumnType.YesNo Then Return "yesno"
+    Private Shared Function ImportTypeName(type As SilaImportColumnType) As String
+        If type = SilaImportColumnType.Decimal Then Return "decimal"
+        If type = SilaImportColumnType.Integer Then Return "integer"
+        If type = SilaImportColumnType.Date Then Return "date"
+        If type = SilaImportColumnType.YesNo Then Return "yesno"
         Return "text"
     End Function
 
@@ -201,7 +201,7 @@ Partial Public NotInheritable Class VelratoWebRequests
 
     Private Shared Function ImportProfileKey(body As JObject) As String
         Dim key As String = Text(body, "profile", 30, "profile")
-        If Not ImportProfileKeys.Contains(key) Then Throw New VelratoWebRejection("WEB_SMART_IMPORT_PROFILE_INVALID", "profile")
+        If Not ImportProfileKeys.Contains(key) Then Throw New SilaWebRejection("WEB_SMART_IMPORT_PROFILE_INVALID", "profile")
         Return key
     End Function
 
@@ -211,7 +211,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' the request through Id with required True.
         If token Is Nothing OrElse token.Type = JTokenType.Null Then Return New JObject()
         Dim context As JObject = TryCast(token, JObject)
-        If context Is Nothing Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "context")
+        If context Is Nothing Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "context")
         Allow(context, "context.", "kind", "sheet_id", "store_id", "to_store_id", "session_id", "parent_id", "account_kind", "note")
         Return context
     End Function
@@ -270,14 +270,14 @@ Partial Public NotInheritable Class VelratoWebRequests
         If parentID > 0 Then
             ' The parent must match exactly one row that is neither deleted nor hidden.
             If CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblTree WHERE TreeID=@p AND ISNULL(Del,0)<>1 AND ISNULL(HideTree,0)=0", "@p", parentID) <> 1 Then
-                Throw New VelratoWebRejection("WEB_ACCOUNT_UNAVAILABLE", "context.parent_id")
+                Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", "context.parent_id")
             End If
             kind = NewCardParentKind(c, tx, user, parentID, "context.parent_id")
         Else
             kind = CardKindOf(Text(context, "account_kind", 20, "context.account_kind"))
             ' Without a parent, the user needs either the permission of the chosen kind or the
             ' general chart permission.
-            If Not user.Can(kind.Permission) AndAlso Not user.Can(ChartPermission) Then Throw New VelratoWebRejection("WEB_PERMISSION_DENIED", "context.account_kind")
+            If Not user.Can(kind.Permission) AndAlso Not user.Can(ChartPermission) Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "context.account_kind")
             parentID = CardRoot(c, tx, kind)
         End If
         ' The ISNULL defaults give empty text or zero instead of DBNull for the parent's number,
@@ -297,7 +297,7 @@ Partial Public NotInheritable Class VelratoWebRequests
 
     Private Shared Sub ImportPrepareInvoice(c As SqlConnection, tx As SqlTransaction, user As WebUser, context As JObject, setup As ImportSetup)
         Dim kindName As String = Text(context, "kind", 30, "context.kind"), kind As Integer
-        If Not ImportInvoiceKinds.TryGetValue(kindName, kind) Then Throw New VelratoWebRejection("WEB_SMART_IMPORT_PROFILE_INVALID", "context.kind")
+        If Not ImportInvoiceKinds.TryGetValue(kindName, kind) Then Throw New SilaWebRejection("WEB_SMART_IMPORT_PROFILE_INVALID", "context.kind")
         Demand(user, VelratoPermissionCatalog.DocumentPermissionKey(kind, "access"), "context.kind")
         Dim sheetRow As DataRow = Sheet(c, tx, user, Id(context, "sheet_id", "context.sheet_id", True), kind), sheetID As Integer = Convert.ToInt32(NumberOf(sheetRow, "SheetID"))
         Dim storeID As Integer = Id(context, "store_id", "context.store_id", False)
@@ -305,7 +305,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         If storeID <= 0 Then storeID = user.StoreID
         ' A user bound to a store may pick another store only with the change-store permission. A
         ' user with no store (StoreID 0) may pick any store.
-        If user.StoreID > 0 AndAlso storeID <> user.StoreID AndAlso Not user.Can("inventory.changestore.access") Then Throw New VelratoWebRejection("WEB_STORE_NOT_ALLOWED", "context.store_id")
+        If user.StoreID > 0 AndAlso storeID <> user.StoreID AndAlso Not user.Can("inventory.changestore.access") Then Throw New SilaWebRejection("WEB_STORE_NOT_ALLOWED", "context.store_id")
         Dim prog As DataRow = setup.Prog
         ' These form types never check stock, whatever the sheet says. For other types, the check
         ' is also skipped when the sheet's SkipCheackItemMelsavel is 1.
@@ -367,15 +367,15 @@ Partial Public NotInheritable Class VelratoWebRequests
 
     Private Shared Sub ImportPrepareReceipts(c As SqlConnection, tx As SqlTransaction, user As WebUser, context As JObject, setup As ImportSetup)
         Dim kindName As String = Text(context, "kind", 30, "context.kind"), kind As Integer
-        If Not ImportReceiptKinds.TryGetValue(kindName, kind) Then Throw New VelratoWebRejection("WEB_SMART_IMPORT_PROFILE_INVALID", "context.kind")
+        If Not ImportReceiptKinds.TryGetValue(kindName, kind) Then Throw New SilaWebRejection("WEB_SMART_IMPORT_PROFILE_INVALID", "context.kind")
         Dim permission As String = VelratoPermissionCatalog.ReceiptPermissionKey(kind, "create")
         ' An empty permission key means the receipt kind has no create permission, so the request
         ' is denied.
-        If permission = "" Then Throw New VelratoWebRejection("WEB_PERMISSION_DENIED", "kind")
+        If permission = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "kind")
         Demand(user, permission, "kind") : DemandReceiptApprove(user, kind)
         Dim sheetRow As DataRow = Sheet(c, tx, user, Id(context, "sheet_id", "context.sheet_id", True), kind)
         ' Sheets with ChEsalSarfDriver set to 1 are refused here.
-        If NumberOf(sheetRow, "ChEsalSarfDriver") = 1D Then Throw New VelratoWebRejection("WEB_SHEET_IN_DESKTOP", "context.sheet_id")
+        If NumberOf(sheetRow, "ChEsalSarfDriver") = 1D Then Throw New SilaWebRejection("WEB_SHEET_IN_DESKTOP", "context.sheet_id")
         Dim sheetID As Integer = Convert.ToInt32(NumberOf(sheetRow, "SheetID")), prog As DataRow = setup.Prog
         ' The user's own cash account takes precedence. Otherwise the sheet's account is used, the
         ' _da column for kind 9 and the _ma column for every other kind.

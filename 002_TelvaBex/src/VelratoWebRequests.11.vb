@@ -48,7 +48,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Allow(body, "", {"version", "client_time",
                          "account_id", "stopped_before", "changes", "offline"})
         Dim offline = OfflineOf(body)
-        If offline Is Nothing Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "offline")
+        If offline Is Nothing Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "offline")
         StampOffline(c, tx, request, offline)
         ' A replayed envelope returns the outcome recorded for it, so no change is applied twice.
         Dim replay = OfflineDuplicate(c, tx, request, offline, "account", 0)
@@ -68,11 +68,11 @@ Partial Public NotInheritable Class VelratoWebRequests
                                         ByVal body As JObject, ByVal run As CardRun)
         Dim acc = Id(body, "account_id", "account_id", True)
         ' Zero or a negative id is refused.
-        If acc <= 0 Then Throw New VelratoWebRejection("WEB_ID_REQUIRED", "account_id")
+        If acc <= 0 Then Throw New SilaWebRejection("WEB_ID_REQUIRED", "account_id")
         run.CardId = acc
         Dim parsed = CardChanges(body, "changes", "", AccountCardFields, Nothing)
         ' An empty change list refuses the envelope rather than recording an unchanged edit.
-        If parsed.Count = 0 Then Throw New VelratoWebRejection("WEB_NOTHING_TO_UPDATE", "")
+        If parsed.Count = 0 Then Throw New SilaWebRejection("WEB_NOTHING_TO_UPDATE", "")
         ' Only changes whose field has a column are written here or listed as pending on a hold.
         Dim existing = parsed.Where(Function(ch) ch.Field.Column <> "").ToList
         ' UPDLOCK with HOLDLOCK keeps the row locked until the transaction ends, so the before
@@ -82,7 +82,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' A missing row or a nonzero Del holds every change and writes nothing.
         If rows.Rows.Count <> 1 OrElse NumberOf(rows.Rows(0), "Del") <> 0 Then
             run.Pending.AddRange(existing.Select(Function(ch) ch.Field.Key))
-            run.Reasons.Add(New VelratoWebRejection(DesktopCardDeletedCode, "account_id"))
+            run.Reasons.Add(New SilaWebRejection(DesktopCardDeletedCode, "account_id"))
             Return
         End If
         Dim row = rows.Rows(0)
@@ -92,7 +92,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             OrElse (Not user.Can(ChartPermission) AndAlso
                     Not AccountKinds(c, tx, acc, False, False, False).Any(Function(k) Not k.MiddleLevel)) Then
             run.Pending.AddRange(existing.Select(Function(ch) ch.Field.Key))
-            run.Reasons.Add(New VelratoWebRejection(DesktopCardNoRightCode, "account_id"))
+            run.Reasons.Add(New SilaWebRejection(DesktopCardNoRightCode, "account_id"))
             Return
         End If
         run.Number = TextOf(row, "TreeNum")
@@ -103,7 +103,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             AndAlso Not CardStoppedBefore(body) _
             AndAlso Not parsed.Any(Function(ch) ch.Field.Key = "hidden") Then
             run.Pending.AddRange(existing.Select(Function(ch) ch.Field.Key))
-            run.Reasons.Add(New VelratoWebRejection(DesktopCardStoppedCode, "account_id"))
+            run.Reasons.Add(New SilaWebRejection(DesktopCardStoppedCode, "account_id"))
             Return
         End If
         Dim sets As New List(Of String)
@@ -112,10 +112,10 @@ Partial Public NotInheritable Class VelratoWebRequests
         For Each ch In existing
             ' A column missing from the table refuses the whole request, not just this field.
             If Not row.Table.Columns.Contains(ch.Field.Column) Then _
-                Throw New VelratoWebRejection("WEB_KIND_NOT_AVAILABLE", ch.Field.Key)
+                Throw New SilaWebRejection("WEB_KIND_NOT_AVAILABLE", ch.Field.Key)
             ' A blank or whitespace-only name refuses the whole request before any comparison.
             If ch.Field.Key = "name" AndAlso ch.NewText.Trim = "" _
-                Then Throw New VelratoWebRejection("WEB_ACCOUNT_NAME_REQUIRED", "name")
+                Then Throw New SilaWebRejection("WEB_ACCOUNT_NAME_REQUIRED", "name")
             ' Result 1 writes the field and result 2 holds it for approval with its caption. Any
             ' other result leaves the field out of both lists.
             Select Case CardDecide(CardStoredText(ch.Field, row(ch.Field.Column)),
@@ -185,7 +185,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                          "item_id", "stopped_before", "changes", "units", "barcodes",
                          "offline", "category_ref", "slabs"})
         Dim offline = OfflineOf(body)
-        If offline Is Nothing Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "offline")
+        If offline Is Nothing Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "offline")
         StampOffline(c, tx, request, offline)
         Dim replay = OfflineDuplicate(c, tx, request, offline, "account", 0)
         If replay IsNot Nothing Then Return replay
@@ -209,7 +209,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim requestId As Guid
         If ref.Type <> JTokenType.String OrElse
            Not Guid.TryParse(CStr(ref), requestId) _
-            Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "category_ref")
+            Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "category_ref")
         Dim hook As JObject = Nothing
         Dim changes = TryCast(body("changes"), JArray)
         If changes IsNot Nothing Then
@@ -221,7 +221,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 End If
             Next
         End If
-        If hook Is Nothing Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "category_ref")
+        If hook Is Nothing Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "category_ref")
         Dim resolved = ResolveRef(c, tx, request, "category.create", requestId, "category_ref")
         ' Only the first change naming the category field takes the resolved id, and its "new"
         ' value is overwritten.
@@ -246,10 +246,10 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' More rows than maxRows (200 by default), or a value that is not an array, refuses the
         ' whole envelope.
         If arr Is Nothing OrElse arr.Count > maxRows Then _
-            Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", name)
+            Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", name)
         For Each item In arr
             Dim row = TryCast(item, JObject)
-            If row Is Nothing Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", name)
+            If row Is Nothing Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", name)
             out.Add(row)
         Next
         Return out
@@ -262,7 +262,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' The match is exact and case-sensitive. A missing or non-string op reads as "" and
         ' refuses.
         If op <> "add" AndAlso op <> "change" AndAlso op <> "remove" _
-            Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", path & "op")
+            Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", path & "op")
         Return op
     End Function
 

@@ -119,7 +119,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 ' COL_LENGTH lets this statement run on databases that have no EsalPrinted column.
                 Exec(c, tx, "IF COL_LENGTH(N'dbo.TblEsal',N'EsalPrinted') IS NOT NULL UPDATE dbo.TblEsal SET EsalPrinted=0 WHERE EsalID=@e AND DocumentType=@s", "@e", documentID, "@s", sheetID)
             Else
-                Dim lines As List(Of VelratoWebRejection) = BranchDocEditReservation(c, tx, row, user,
+                Dim lines As List(Of SilaWebRejection) = BranchDocEditReservation(c, tx, row, user,
                     TryCast(body("body"), JObject), target, force, eventDate, facts.ConnectionString)
                 If lines.Count > 0 Then
                     ' Rolled back before returning, so a blocked edit keeps none of its partial
@@ -138,7 +138,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             result.HistoryWasf = result.HistoryText & " رقم [ " & result.DocumentNo & " ]"
             WriteUserHistory(c, tx, user.UserNo, result, If(deleting, "receipt.delete", "receipt.update"))
             Return result
-        Catch rejection As VelratoWebRejection When rejection.Code <> OfflineDependencyCode AndAlso rejection.Code <> FinancialTxnBusyCode
+        Catch rejection As SilaWebRejection When rejection.Code <> OfflineDependencyCode AndAlso rejection.Code <> FinancialTxnBusyCode
             tx.Rollback(BranchDocSavePoint)
             Return BranchDocWaiting(row, offline, facts, rejection.Code, rejection.Field, currentAfterCode,
                 sheetID, sheetID, documentID, Nothing)
@@ -154,17 +154,17 @@ Partial Public NotInheritable Class VelratoWebRequests
     ''' review blockers the financial guard raised, or an empty list on
     ''' success.</summary>
     Private Shared Function BranchDocEditReservation(c As SqlConnection, tx As SqlTransaction, row As DataRow,
-        user As WebUser, body As JObject, t As DocTarget, force As Boolean, newDate As Date?, connectionString As String) As List(Of VelratoWebRejection)
-        If body Is Nothing Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "body")
+        user As WebUser, body As JObject, t As DocTarget, force As Boolean, newDate As Date?, connectionString As String) As List(Of SilaWebRejection)
+        If body Is Nothing Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "body")
         ' A Nothing connection string falls back to the open connection's string; an empty string
         ' does not.
         Dim edited As ReservationEdit = BranchDocReservationPrepare(c, tx, row, user, body, t, newDate, If(connectionString, c.ConnectionString))
-        Dim blocking As List(Of VelratoWebRejection) = BranchDocBlocking(edited.Review, force, row)
+        Dim blocking As List(Of SilaWebRejection) = BranchDocBlocking(edited.Review, force, row)
         ' Blockers return before the replacement, so nothing is written while the caller rolls
         ' back to the savepoint.
         If blocking.Count > 0 Then Return blocking
         VelratoReceiptFastSave.ReplaceWithin(edited.Request, c, tx, t.DocumentID, t.QaidID, t.DocumentNo, edited.EsalColumns, edited.QaidNoColumns)
-        Return New List(Of VelratoWebRejection)
+        Return New List(Of SilaWebRejection)
     End Function
 
     ''' <summary>The shared form projector for a desktop reservation receipt
@@ -193,24 +193,24 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim edited As New ReservationEdit()
         Dim header As DataRow = t.Header
         Dim offline As OfflineCapture = OfflineOf(body)
-        If offline Is Nothing Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "body.offline")
+        If offline Is Nothing Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "body.offline")
         Allow(body, "", DesktopReservationFields)
         ResolveHeaderRef(c, tx, request, body, offline, "account_ref")
-        If Present(body, "sheet_id") AndAlso Id(body, "sheet_id", "sheet_id", False) <> t.SheetID Then Throw New VelratoWebRejection("WEB_SHEET_NOT_ALLOWED", "sheet_id")
+        If Present(body, "sheet_id") AndAlso Id(body, "sheet_id", "sheet_id", False) <> t.SheetID Then Throw New SilaWebRejection("WEB_SHEET_NOT_ALLOWED", "sheet_id")
         ' Any invoice link in the body is refused with the later-activity code rather than
         ' accepted as an edit.
-        If Present(body, "invoice_ref") OrElse Present(body, "invoice_id") OrElse Present(body, "expense_invoice_ref") OrElse Present(body, "expense_invoice_id") Then Throw New VelratoWebRejection(BranchDocLaterCode, "invoice_ref")
+        If Present(body, "invoice_ref") OrElse Present(body, "invoice_id") OrElse Present(body, "expense_invoice_ref") OrElse Present(body, "expense_invoice_id") Then Throw New SilaWebRejection(BranchDocLaterCode, "invoice_ref")
         Dim sheetRow As DataRow = t.SheetRow
         sheetID = t.SheetID
         Dim numberTable As String = Convert.ToString(sheetRow("TblNoName"), CultureInfo.InvariantCulture).Trim()
         ' The number table name comes from the sheet row and is refused unless IsSafeNumberTable
         ' accepts it.
-        If Not VelratoReceiptFastSave.IsSafeNumberTable(numberTable) Then Throw New VelratoWebRejection("WEB_NUMBER_TABLE_INVALID", "sheet_id")
+        If Not VelratoReceiptFastSave.IsSafeNumberTable(numberTable) Then Throw New SilaWebRejection("WEB_NUMBER_TABLE_INVALID", "sheet_id")
 
-        Dim warnings As List(Of VelratoWebRejection) = edited.Review
+        Dim warnings As List(Of SilaWebRejection) = edited.Review
         tree1 = Id(body, "cash_box_id", "cash_box_id", True)
         ' The debit cash box is mandatory. The credit account is optional, and 0 means none.
-        If tree1 <= 0 Then Throw New VelratoWebRejection("WEB_ACCOUNT_REQUIRED", "cash_box_id")
+        If tree1 <= 0 Then Throw New SilaWebRejection("WEB_ACCOUNT_REQUIRED", "cash_box_id")
         DesktopAccountAccepted(c, tx, tree1, "cash_box_id")
         tree2 = Id(body, "account_id", "account_id", False)
         If tree2 > 0 Then DesktopAccountAccepted(c, tx, tree2, "account_id")
@@ -232,12 +232,12 @@ Partial Public NotInheritable Class VelratoWebRequests
         driverNisbaID = CLng(NumberOf(sheetRow, "TreeID_DriverNisba"))
         ' The naqaba and balady ratio accounts are always required. The driver ratio account is
         ' required only for a driver cost outside jarjari mode.
-        If naqabaNisbaID <= 0 OrElse baladyNisbaID <= 0 OrElse (driverCost AndAlso Not useJarjari AndAlso driverNisbaID <= 0) Then Throw New VelratoWebRejection("WEB_ACCOUNT_REQUIRED", "sheet_id")
+        If naqabaNisbaID <= 0 OrElse baladyNisbaID <= 0 OrElse (driverCost AndAlso Not useJarjari AndAlso driverNisbaID <= 0) Then Throw New SilaWebRejection("WEB_ACCOUNT_REQUIRED", "sheet_id")
         ' The allowed-discount account comes from the first TblTreeStatic row. NULL or no row
         ' yields 0.
         discountTree = CLng(Convert.ToDecimal(If(VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(TreeID_AlKhasmAlMasmoh,0) FROM dbo.TblTreeStatic"), 0), CultureInfo.InvariantCulture))
         ' A nonzero discount needs both that account and a credit account.
-        If discount <> 0D AndAlso (discountTree <= 0 OrElse tree2 <= 0) Then Throw New VelratoWebRejection("WEB_ACCOUNT_REQUIRED", "discount")
+        If discount <> 0D AndAlso (discountTree <= 0 OrElse tree2 <= 0) Then Throw New SilaWebRejection("WEB_ACCOUNT_REQUIRED", "discount")
 
         Dim tree2Cost As Integer = Id(body, "cost_center_id", "cost_center_id", False)
         TakeDesktopLaneReasons(warnings)
@@ -271,7 +271,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ReservationPut(EsalRow, "DocumentWait", 0)
         If Present(body, "credit_account_name") Then
             Dim creditLabel As JToken = body("credit_account_name")
-            If creditLabel.Type <> JTokenType.String OrElse CStr(creditLabel).Length > 400 Then Throw New VelratoWebRejection("WEB_TEXT_INVALID", "credit_account_name")
+            If creditLabel.Type <> JTokenType.String OrElse CStr(creditLabel).Length > 400 Then Throw New SilaWebRejection("WEB_TEXT_INVALID", "credit_account_name")
             ReservationPut(EsalRow, "TreeName_da", CStr(creditLabel))
         Else
             ReservationPut(EsalRow, "TreeName_da", Nothing)
@@ -334,7 +334,7 @@ Partial Public NotInheritable Class VelratoWebRequests
     Private Shared Function DesktopWorkOrderDelete(c As SqlConnection, tx As SqlTransaction, row As DataRow, user As WebUser, body As JObject) As Outcome
         ' Only desktop rows reach the shared runner through this entry point; the approval path
         ' calls the runner directly.
-        If Not IsDesktopRow(row) Then Throw New VelratoWebRejection("WEB_KIND_NOT_AVAILABLE", "kind")
+        If Not IsDesktopRow(row) Then Throw New SilaWebRejection("WEB_KIND_NOT_AVAILABLE", "kind")
         Return DesktopWorkOrderDeleteRun(c, tx, row, user, body, force:=False)
     End Function
 
@@ -346,10 +346,10 @@ Partial Public NotInheritable Class VelratoWebRequests
                                                       force As Boolean) As Outcome
         Allow(body, "", WorkOrderDeleteFields)
         Dim offline As OfflineCapture = OfflineOf(body)
-        If offline Is Nothing Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "offline")
+        If offline Is Nothing Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "offline")
         Dim before As String = Text(body, "before_print", 64, "before_print")
         ' The print must be exactly 64 lowercase hex characters; uppercase is refused.
-        If Not Regex.IsMatch(before, "^[0-9a-f]{64}$") Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "before_print")
+        If Not Regex.IsMatch(before, "^[0-9a-f]{64}$") Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "before_print")
         Dim workOrder As Integer = Id(body, "work_order_id", "work_order_id", True)
         Dim workOrderNo As String = If(Present(body, "number"), Text(body, "number", 60, "number"), "")
         ' 7777 is the work order document type used in every query and outcome below.
@@ -423,7 +423,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         user As WebUser, connectionString As String) As Outcome
         ' Only a request held with the changed code is released. Anything else is refused with its
         ' stored code, or with the later-activity code when that column is missing, NULL or blank.
-        If Not request.Table.Columns.Contains("ResultCode") OrElse Convert.ToString(request("ResultCode"), CultureInfo.InvariantCulture) <> BranchDocChangedCode Then Throw New VelratoWebRejection(If(request.Table.Columns.Contains("ResultCode") AndAlso Not IsDBNull(request("ResultCode")) AndAlso Convert.ToString(request("ResultCode"), CultureInfo.InvariantCulture) <> "", Convert.ToString(request("ResultCode"), CultureInfo.InvariantCulture), BranchDocLaterCode), "document_id")
+        If Not request.Table.Columns.Contains("ResultCode") OrElse Convert.ToString(request("ResultCode"), CultureInfo.InvariantCulture) <> BranchDocChangedCode Then Throw New SilaWebRejection(If(request.Table.Columns.Contains("ResultCode") AndAlso Not IsDBNull(request("ResultCode")) AndAlso Convert.ToString(request("ResultCode"), CultureInfo.InvariantCulture) <> "", Convert.ToString(request("ResultCode"), CultureInfo.InvariantCulture), BranchDocLaterCode), "document_id")
         Dim body As JObject = Parse(Convert.ToString(request("Payload"), CultureInfo.InvariantCulture))
         ' The approving admin runs with the request's connection string and dimension context.
         user.ConnectionString = connectionString
@@ -435,7 +435,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim result As Outcome = DesktopWorkOrderDeleteRun(c, tx, request, user, body, force:=True)
         ' A retry that still waits fails the approval with its own code, or the later-activity
         ' code when that code is blank.
-        If result.State = "awaiting_approval" Then Throw New VelratoWebRejection(If(result.ResultCode = "", BranchDocLaterCode, result.ResultCode), "document_id")
+        If result.State = "awaiting_approval" Then Throw New SilaWebRejection(If(result.ResultCode = "", BranchDocLaterCode, result.ResultCode), "document_id")
         Return result
     End Function
 

@@ -21,7 +21,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' Permission is checked before the table and setting checks, so a caller without access
         ' gets the permission error first.
         Demand(user, "accountcards.party.access", "kind")
-        If Not ObjectExists(c, tx, "dbo.TblParty") Then Throw New VelratoWebRejection(
+        If Not ObjectExists(c, tx, "dbo.TblParty") Then Throw New SilaWebRejection(
             "WEB_SUBLEDGER_UNAVAILABLE", "name")
         ' HOLDLOCK keeps the read setting rows locked until the transaction ends, so the subledger
         ' flag cannot change under this card insert. Exactly one global row (ProgGroupNo 0 or
@@ -29,7 +29,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         If CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblProgSetting " &
                 "WITH(HOLDLOCK) WHERE ISNULL(ProgGroupNo,0)=0 AND " &
                 "ISNULL(UseSubLedger,0)=1") <> 1 Then Throw _
-            New VelratoWebRejection("WEB_SUBLEDGER_DISABLED", "name")
+            New SilaWebRejection("WEB_SUBLEDGER_DISABLED", "name")
         Dim p As New VelratoPartyRecord With {
             .PartyName = Text(body, "name", 50, "name"),
             .Email = Text(body, "email", 50, "email"),
@@ -38,13 +38,13 @@ Partial Public NotInheritable Class VelratoWebRequests
             .Note = Text(body, "note", 3000, "note")}
         ' Whitespace-only names reject. The record keeps the text as read, while the response and
         ' history use the trimmed form.
-        If p.PartyName.Trim() = "" Then Throw New VelratoWebRejection(
+        If p.PartyName.Trim() = "" Then Throw New SilaWebRejection(
             "WEB_NAME_REQUIRED", "name")
         Dim id As Long = VelratoPartyService.CreateGeneralCardWithin(
             c, tx, p, user.UserNo, Function(n) user.Can("accountcards.party." & n))
         ' DocumentID is an Integer, so a larger new id is rejected rather than overflowing in
         ' CInt.
-        If id > Integer.MaxValue Then Throw New VelratoWebRejection(
+        If id > Integer.MaxValue Then Throw New SilaWebRejection(
             "WEB_ID_INVALID", "name")
         Return New Outcome With {.DocumentID = CInt(id), .Posted = True,
             .ResultCode = "created", .ResultJson = New JObject(
@@ -74,29 +74,29 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' A half pair rejects and names the missing member, e.g. party 12 without a control points
         ' at subledger_control_id.
         If controlId <= 0 OrElse partyId <= 0 Then Throw New _
-            VelratoWebRejection("WEB_SUBLEDGER_PAIR_REQUIRED",
+            SilaWebRejection("WEB_SUBLEDGER_PAIR_REQUIRED",
             path & If(controlId <= 0, "subledger_control_id", "subledger_party_id"))
         ' account_ref cannot be combined with a subledger pair.
         If Present(item, "account_ref") Then Throw New _
-            VelratoWebRejection("WEB_INVALID_ENVELOPE", path & "account_ref")
+            SilaWebRejection("WEB_INVALID_ENVELOPE", path & "account_ref")
         If Not ObjectExists(c, tx, "dbo.TblSubLedgerControl") OrElse
            Not ObjectExists(c, tx, "dbo.TblPartyLink") OrElse
            Not ObjectExists(c, tx, "dbo.TblParty") Then Throw New _
-            VelratoWebRejection("WEB_SUBLEDGER_UNAVAILABLE",
+            SilaWebRejection("WEB_SUBLEDGER_UNAVAILABLE",
                 path & "subledger_control_id")
         ' Same locked check as in card creation. The rejection points at subledger_control_id
         ' because the pair is what depends on the feature.
         If CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblProgSetting " &
                 "WITH(HOLDLOCK) WHERE ISNULL(ProgGroupNo,0)=0 AND " &
                 "ISNULL(UseSubLedger,0)=1") <> 1 Then Throw New _
-            VelratoWebRejection("WEB_SUBLEDGER_DISABLED", path & "subledger_control_id")
+            SilaWebRejection("WEB_SUBLEDGER_DISABLED", path & "subledger_control_id")
         Dim rows As DataTable = VelratoStoreRepository.Table(c, tx,
                 "SELECT sc.PartyType FROM dbo.TblSubLedgerControl sc " &
                 "JOIN dbo.TblTree t ON t.TreeID=sc.TreeID WHERE " &
                 "sc.TreeID=@c AND ISNULL(sc.Del,0)=0 AND " &
                 "ISNULL(t.Del,0)=0 AND ISNULL(t.HideTree,0)=0", "@c", controlId)
         ' The control must match exactly one live, visible tree row; zero or several rows reject.
-        If rows.Rows.Count <> 1 Then Throw New VelratoWebRejection(
+        If rows.Rows.Count <> 1 Then Throw New SilaWebRejection(
             "WEB_SUBLEDGER_CONTROL_UNAVAILABLE",
             path & "subledger_control_id")
         Dim partyType As String = Convert.ToString(rows.Rows(0)("PartyType"), CultureInfo.InvariantCulture)
@@ -114,12 +114,12 @@ Partial Public NotInheritable Class VelratoWebRequests
         If Not VelratoModuleAccessService.PermissionLicenseAllowed(accessField, False) OrElse
                 Not selectable.Any(
                     Function(d) user.Can(accessField & "." & d.ActionName)) Then
-            Throw New VelratoWebRejection("WEB_PERMISSION_DENIED",
+            Throw New SilaWebRejection("WEB_PERMISSION_DENIED",
                 path & "subledger_control_id")
         End If
         If CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblParty WHERE " &
                 "PartyID=@p AND ISNULL(Del,0)=0", "@p", partyId) <> 1 Then Throw _
-            New VelratoWebRejection("WEB_SUBLEDGER_PARTY_UNAVAILABLE",
+            New SilaWebRejection("WEB_SUBLEDGER_PARTY_UNAVAILABLE",
                 path & "subledger_party_id")
         ' Read before the resolveNow exit, so a malformed account_id rejects the request on both
         ' paths.
@@ -134,16 +134,16 @@ Partial Public NotInheritable Class VelratoWebRequests
                 c, tx, partyId, controlId, partyType, user.UserNo)
             ' Checked before CInt, which would overflow above Int32.MaxValue.
             If accountId > Integer.MaxValue Then Throw New _
-                VelratoWebRejection("WEB_ID_INVALID", path & "account_id")
+                SilaWebRejection("WEB_ID_INVALID", path & "account_id")
             ' A sent account_id of 0 or absent skips this check. Any other value must equal the
             ' freshly resolved account, so a client holding a stale derived account is rejected
             ' instead of posting elsewhere.
             If sentAccount > 0 AndAlso sentAccount <> accountId Then Throw New _
-                VelratoWebRejection("WEB_SUBLEDGER_ACCOUNT_CHANGED",
+                SilaWebRejection("WEB_SUBLEDGER_ACCOUNT_CHANGED",
                     path & "account_id")
             Return CInt(accountId)
         Catch ex As VelratoPartyLinkException
-            Throw New VelratoWebRejection("WEB_SUBLEDGER_ACCOUNT_UNAVAILABLE",
+            Throw New SilaWebRejection("WEB_SUBLEDGER_ACCOUNT_UNAVAILABLE",
                 path & "subledger_control_id")
         End Try
     End Function
@@ -151,7 +151,7 @@ Partial Public NotInheritable Class VelratoWebRequests
     Friend Shared Function InvoiceCommandFamily(ByVal kind As String) As Integer
         Dim family As Integer
         If kind Is Nothing OrElse Not InvoiceContextFamilies.TryGetValue(kind, family) Then _
-            Throw New VelratoWebRejection("WEB_KIND_NOT_AVAILABLE", "kind")
+            Throw New SilaWebRejection("WEB_KIND_NOT_AVAILABLE", "kind")
         Return family
     End Function
 
@@ -159,7 +159,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             ByVal sheetId As Integer, ByVal canApprove As Boolean) As JObject
         ' Called only to reject unknown kinds; the family is not needed here.
         InvoiceCommandFamily(kind)
-        If sheetId <= 0 Then Throw New VelratoWebRejection("WEB_ID_REQUIRED", "sheet_id")
+        If sheetId <= 0 Then Throw New SilaWebRejection("WEB_ID_REQUIRED", "sheet_id")
         Dim intents As New JArray("save")
         If canApprove Then intents.Add("save_and_approve")
         ' max is a string with three decimals, matching scale 3.
@@ -182,13 +182,13 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' kind must be a JSON string; numbers are rejected rather than converted.
         Dim kindToken As JToken = body("kind")
         If kindToken Is Nothing OrElse kindToken.Type <> JTokenType.String Then _
-            Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "kind")
+            Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "kind")
         Dim kind As String = kindToken.Value(Of String)()
         Dim family As Integer = InvoiceCommandFamily(kind)
         Demand(user, VelratoPermissionCatalog.DocumentPermissionKey(family, "access"),
                "kind")
         Dim sheetId As Integer = Id(body, "sheet_id", "sheet_id", True)
-        If sheetId <= 0 Then Throw New VelratoWebRejection("WEB_ID_INVALID", "sheet_id")
+        If sheetId <= 0 Then Throw New SilaWebRejection("WEB_ID_INVALID", "sheet_id")
         Dim sh As DataRow = Sheet(c, tx, user, sheetId, family)
         ' The payload reports the sheet id from the stored row, not the request value.
         Dim actualSheet As Integer = Convert.ToInt32(NumberOf(sh, "SheetID"))
@@ -310,7 +310,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             Optional ByVal autoPurchase As JObject = Nothing,
             Optional ByVal hotel As JObject = Nothing) As JObject
         Dim family As Integer = InvoiceCommandFamily(kind)
-        If sheetId <= 0 Then Throw New VelratoWebRejection("WEB_ID_REQUIRED", "sheet_id")
+        If sheetId <= 0 Then Throw New SilaWebRejection("WEB_ID_REQUIRED", "sheet_id")
         Dim result As New JObject(
             New JProperty("schema", "invoice.fields.v1"),
             New JProperty("kind", kind),
@@ -336,13 +336,13 @@ Partial Public NotInheritable Class VelratoWebRequests
         Allow(body, "", {"version", "client_time", "kind", "sheet_id"})
         Dim kindToken As JToken = body("kind")
         If kindToken Is Nothing OrElse kindToken.Type <> JTokenType.String Then _
-            Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "kind")
+            Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "kind")
         Dim kind As String = kindToken.Value(Of String)()
         Dim family As Integer = InvoiceCommandFamily(kind)
         Demand(user, VelratoPermissionCatalog.DocumentPermissionKey(family, "access"),
                "kind")
         Dim sheetId As Integer = Id(body, "sheet_id", "sheet_id", True)
-        If sheetId <= 0 Then Throw New VelratoWebRejection("WEB_ID_INVALID", "sheet_id")
+        If sheetId <= 0 Then Throw New SilaWebRejection("WEB_ID_INVALID", "sheet_id")
         Dim sh As DataRow = Sheet(c, tx, user, sheetId, family)
         Dim actualSheet As Integer = Convert.ToInt32(NumberOf(sh, "SheetID"))
         Dim car As Boolean = NumberOf(ProgRow(c, tx, user),
@@ -406,7 +406,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' Null is allowed only for nullable fields; otherwise it is a missing-date rejection.
         If token.Type = JTokenType.Null Then
             If nullable Then Return New Date?()
-            Throw New VelratoWebRejection("WEB_DATE_REQUIRED", field)
+            Throw New SilaWebRejection("WEB_DATE_REQUIRED", field)
         End If
         Dim d As Date
         ' Only yyyy-MM-dd is accepted. Dates before 1753-01-01 reject because that is the SQL
@@ -414,7 +414,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         If token.Type <> JTokenType.String OrElse
                 Not Date.TryParseExact(CStr(token), "yyyy-MM-dd",
                     CultureInfo.InvariantCulture, DateTimeStyles.None, d) OrElse
-                d < New Date(1753, 1, 1) Then Throw New VelratoWebRejection(
+                d < New Date(1753, 1, 1) Then Throw New SilaWebRejection(
             "WEB_DATE_INVALID", field)
         Return d.Date
     End Function
@@ -428,7 +428,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         If (token.Type <> JTokenType.Integer AndAlso
             token.Type <> JTokenType.String) OrElse Not Integer.TryParse(
                 CStr(token), NumberStyles.None, CultureInfo.InvariantCulture, value) OrElse
-                value < 0 Then Throw New VelratoWebRejection(
+                value < 0 Then Throw New SilaWebRejection(
             "WEB_ID_INVALID", field)
         Return value
     End Function

@@ -20,14 +20,14 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim requestedIntent As Boolean? = ReadInvoiceEntryIntent(body)
         Dim access As String = VelratoPermissionCatalog.DocumentPermissionKey(kind, "access")
         ' A kind without a document permission key is refused before any other check.
-        If access = "" Then Throw New VelratoWebRejection("WEB_PERMISSION_DENIED", "")
+        If access = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
         DemandKind(user, access)
 
         ' 1) Target book.
         Dim sheetId As Integer = Id(body, "sheet_id", "sheet_id", fixedSheet > 0)
         ' A fixed book makes sheet_id required and must match it exactly.
         If fixedSheet > 0 AndAlso sheetId <> fixedSheet _
-            Then Throw New VelratoWebRejection("WEB_SHEET_NOT_ALLOWED", "sheet_id")
+            Then Throw New SilaWebRejection("WEB_SHEET_NOT_ALLOWED", "sheet_id")
         Dim sheetRow As DataRow = Sheet(c, tx, user, sheetId, kind)
         Dim realSheet As Integer = CInt(sheetRow("SheetID"))
 
@@ -48,7 +48,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                     AndAlso desktopPayment.Type <> JTokenType.Null) Then
                     Dim payment As JObject = TryCast(desktopPayment, JObject)
                     If payment Is Nothing Then _
-                        Throw New VelratoWebRejection("WEB_PAYMENT_REQUIRED", "payment")
+                        Throw New SilaWebRejection("WEB_PAYMENT_REQUIRED", "payment")
                     Allow(payment, "payment.", New String() {"mode", "card_amount",
                           "card_account_id"})
                     Dim mode As String = Text(payment, "mode", 10,
@@ -58,20 +58,20 @@ Partial Public NotInheritable Class VelratoWebRequests
                         mode = "bank" OrElse mode = "mixed"
                     Dim paidPayment As Boolean = mode = "paid"
                     If paidPayment AndAlso Not desktopRequestActive _
-                        Then Throw New VelratoWebRejection("WEB_PAYMENT_REQUIRED",
+                        Then Throw New SilaWebRejection("WEB_PAYMENT_REQUIRED",
                                                         "payment.mode")
                     Dim transitReceipt As Boolean = mode = "in_transit"
                     If transitReceipt Then
                         ' In-transit receipts exist only for purchases sent by a desktop request.
                         If Not desktopRequestActive OrElse kind <> 2 Then _
-                            Throw New VelratoWebRejection("WEB_PAYMENT_REQUIRED",
+                            Throw New SilaWebRejection("WEB_PAYMENT_REQUIRED",
                                                        "payment.mode")
                     End If
                     ' With both paid and in_transit limited to desktop requests, a purchase that
                     ' sends a payment object is accepted only while desktopRequestActive is true.
                     If kind = 2 AndAlso payment IsNot Nothing _
                         AndAlso Not paidPayment AndAlso Not transitReceipt Then _
-                        Throw New VelratoWebRejection("WEB_PAYMENT_REQUIRED",
+                        Throw New SilaWebRejection("WEB_PAYMENT_REQUIRED",
                                                    "payment.mode")
                     ' The book's cash/credit setting limits the payment modes.
                     Dim uncategorized As Integer = CInt(NumberOf(sheetRow, "FatoraNaqdyAjel"))
@@ -81,12 +81,12 @@ Partial Public NotInheritable Class VelratoWebRequests
                             (mode = "credit" OrElse paidPayment OrElse
                              transitReceipt) _
                         AndAlso Not DesktopWaits("WEB_BOOK_CASH_ONLY", "payment.mode") _
-                            Then Throw New VelratoWebRejection("WEB_BOOK_CASH_ONLY",
+                            Then Throw New SilaWebRejection("WEB_BOOK_CASH_ONLY",
                                                             "payment.mode")
                     If uncategorized = 2 AndAlso (mode = "cash" OrElse cardPayment) _
                         AndAlso Not DesktopWaits("WEB_BOOK_CREDIT_ONLY",
                                                  "payment.mode") _
-                            Then Throw New VelratoWebRejection("WEB_BOOK_CREDIT_ONLY",
+                            Then Throw New SilaWebRejection("WEB_BOOK_CREDIT_ONLY",
                                                             "payment.mode")
                     ' A delivery book needs a credit sale and a delivery date.
                     If kind = 1 AndAlso Decimal.Compare(
@@ -94,13 +94,13 @@ Partial Public NotInheritable Class VelratoWebRequests
                         ' A delivery book sale must be on credit; the refusal reuses the account
                         ' code. delivery_at must be a non-blank string.
                         If mode <> "credit" Then _
-                            Throw New VelratoWebRejection("WEB_ACCOUNT_REQUIRED",
+                            Throw New SilaWebRejection("WEB_ACCOUNT_REQUIRED",
                                                        "account_id")
                         Dim deliveryNote As JToken = body("delivery_at")
                         If deliveryNote Is Nothing OrElse
                             deliveryNote.Type <> JTokenType.String OrElse
                             CStr(deliveryNote).Trim() = "" Then _
-                            Throw New VelratoWebRejection("WEB_DELIVERY_REQUIRED",
+                            Throw New SilaWebRejection("WEB_DELIVERY_REQUIRED",
                                                        "delivery_at")
                     End If
                     ' Card fields are refused outside card modes; the error names card_amount
@@ -108,7 +108,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                     If Not cardPayment Then
                         If Present(payment, "card_amount") OrElse
                             Present(payment, "card_account_id") _
-                            Then Throw New VelratoWebRejection(
+                            Then Throw New SilaWebRejection(
                                 "WEB_INVALID_ENVELOPE",
                                 If(Present(payment, "card_amount"),
                                    "payment.card_amount",
@@ -116,19 +116,19 @@ Partial Public NotInheritable Class VelratoWebRequests
                     End If
                     If mode = "credit" Then
                         If accountId <= 0 _
-                            Then Throw New VelratoWebRejection("WEB_ACCOUNT_REQUIRED",
+                            Then Throw New SilaWebRejection("WEB_ACCOUNT_REQUIRED",
                                                              "account_id")
                         If kind = 1 Then
                             Demand(user, "sales.creditinvoice.access", "payment.mode")
                         End If
                     ElseIf paidPayment Then
                         If accountId <= 0 _
-                            Then Throw New VelratoWebRejection("WEB_ACCOUNT_REQUIRED",
+                            Then Throw New SilaWebRejection("WEB_ACCOUNT_REQUIRED",
                                                              "account_id")
                         creditSale = False
                     ElseIf transitReceipt Then
                         If accountId <= 0 _
-                            Then Throw New VelratoWebRejection("WEB_ACCOUNT_REQUIRED",
+                            Then Throw New SilaWebRejection("WEB_ACCOUNT_REQUIRED",
                                                              "account_id")
                     ElseIf mode = "cash" OrElse cardPayment Then
                         If accountId > 0 _
@@ -137,7 +137,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                                    "WEB_CARD_SALE_WITHOUT_ACCOUNT_ONLY",
                                    "WEB_CASH_SALE_WITHOUT_ACCOUNT_ONLY"),
                                 "account_id") _
-                            Then Throw New VelratoWebRejection(
+                            Then Throw New SilaWebRejection(
                                 If(cardPayment,
                                    "WEB_CARD_SALE_WITHOUT_ACCOUNT_ONLY",
                                    "WEB_CASH_SALE_WITHOUT_ACCOUNT_ONLY"),
@@ -152,7 +152,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                         Dim deviceBox As Integer = DesktopBranchCashBox(body)
                         If deviceBox > 0 Then cashBox = deviceBox
                         If cashBox <= 0 _
-                            Then Throw New VelratoWebRejection("WEB_CASHBOX_NOT_ALLOWED",
+                            Then Throw New SilaWebRejection("WEB_CASHBOX_NOT_ALLOWED",
                                                              "payment.mode")
                         If Not DesktopAccountAccepted(c, tx, cashBox, "payment.mode") Then
                             RequireLeafUnder(c, tx, cashBox, "TreeID_Khazena",
@@ -168,23 +168,23 @@ Partial Public NotInheritable Class VelratoWebRequests
                                                     "payment.card_amount", True)
                             ' A mixed payment must state its card amount.
                             If mode = "mixed" AndAlso Not cardAmount.HasValue Then _
-                                Throw New VelratoWebRejection("WEB_AMOUNT_REQUIRED",
+                                Throw New SilaWebRejection("WEB_AMOUNT_REQUIRED",
                                                            "payment.card_amount")
                         Else
                             cardTreeID = DefaultCardAccount(c, tx, user, defaults)
                         End If
                     Else
-                        Throw New VelratoWebRejection("WEB_PAYMENT_REQUIRED",
+                        Throw New SilaWebRejection("WEB_PAYMENT_REQUIRED",
                                                    "payment.mode")
                     End If
                 Else
                     If accountId <= 0 _
-                        Then Throw New VelratoWebRejection("WEB_ACCOUNT_REQUIRED",
+                        Then Throw New SilaWebRejection("WEB_ACCOUNT_REQUIRED",
                                                         "account_id")
                 End If
             Case Else
                 If accountId <= 0 _
-                    Then Throw New VelratoWebRejection("WEB_ACCOUNT_REQUIRED",
+                    Then Throw New SilaWebRejection("WEB_ACCOUNT_REQUIRED",
                                                     "account_id")
         End Select
         ' Credit, paid and in-transit paths still get a cash box here; it may remain 0 and is not
@@ -224,14 +224,14 @@ Partial Public NotInheritable Class VelratoWebRequests
             ' A desktop request tolerates a missing account row; tree then stays Nothing, which
             ' skips the currency and limit checks.
             If tree Is Nothing AndAlso Not desktopRequestActive _
-                Then Throw New VelratoWebRejection("WEB_ACCOUNT_UNAVAILABLE",
+                Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE",
                                                 "account_id")
             Dim treeCurrency As Integer = If(tree Is Nothing, 0,
                 Convert.ToInt32(tree("TreeCurrID")))
             ' A TreeCurrID of 0 lets the party use any currency.
             If treeCurrency > 0 AndAlso treeCurrency <> currencyId _
                 AndAlso Not desktopRequestActive _
-                Then Throw New VelratoWebRejection("WEB_CURRENCY_MISMATCH", "currency_id")
+                Then Throw New SilaWebRejection("WEB_CURRENCY_MISMATCH", "currency_id")
         End If
 
         ' 4) Store and cost center.
@@ -251,7 +251,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         If storeId <= 0 OrElse Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx,
                "SELECT COUNT(*) FROM dbo.TblStore WHERE StoreID=@s",
                "@s", storeId)) <> 1 _
-            Then Throw New VelratoWebRejection("WEB_STORE_NOT_ALLOWED", "store_id")
+            Then Throw New SilaWebRejection("WEB_STORE_NOT_ALLOWED", "store_id")
 
         Dim costCenter As Integer = CInt(NumberOf(sheetRow, "FatoraTreeCostID"))
         If costCenter <= 0 Then costCenter = user.TreeCostID
@@ -277,7 +277,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim items As JArray = TryCast(body("lines"), JArray)
         If items Is Nothing OrElse items.Count < 1 _
             OrElse items.Count > MaxLinesOf(ImportMaxDocumentRows) _
-            Then Throw New VelratoWebRejection("WEB_LINES_REQUIRED", "lines")
+            Then Throw New SilaWebRejection("WEB_LINES_REQUIRED", "lines")
 
         ' The screen price context is loaded only for users who cannot change prices; purchases
         ' load the cost context instead.
@@ -303,7 +303,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim expiryEnabled As Boolean? = Nothing
         Dim seenSerials As New HashSet(Of String)(StringComparer.Ordinal)
         Dim serialMismatches As New List(Of String)()
-        Dim review As New List(Of VelratoWebRejection)()
+        Dim review As New List(Of SilaWebRejection)()
         ' Lines of a fixed book sent with an intent carry their native line ids.
         Dim desktopLines As Boolean = fixedSheet > 0 AndAlso requestedIntent.HasValue
         ' nativeLines must stay index-aligned with draft.Items: one entry per kept line (0 when
@@ -320,7 +320,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             Dim linePrefix As String = "lines[" & iIndex.ToString(CultureInfo.InvariantCulture) & "]."
             Dim line As JObject = TryCast(item, JObject)
             If line Is Nothing _
-                Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "lines")
+                Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "lines")
             Dim lineFields As IEnumerable(Of String) = WithDesktopSlabLineFields(
                 If(lineRefs IsNot Nothing, InvoiceLineFields.Concat(LineRefFields),
                    InvoiceLineFields))
@@ -332,13 +332,13 @@ Partial Public NotInheritable Class VelratoWebRequests
             ' A native id of 0 is exempt from the duplicate check.
             Dim nativeId As Long = If(desktopLines, NativeLineIdOf(line, linePrefix), 0L)
             If nativeId > 0 AndAlso Not seenNativeIds.Add(nativeId) _
-                Then Throw New VelratoWebRejection("WEB_DUPLICATE_LINE",
+                Then Throw New SilaWebRejection("WEB_DUPLICATE_LINE",
                                                 linePrefix & "native_line_id")
             nativeLines.Add(nativeId)
             Dim lineKey As String = Text(line, "line_id", 40, linePrefix & "line_id")
             ' line_id is required and unique with case-sensitive comparison.
             If lineKey = "" OrElse Not seenLines.Add(lineKey) _
-                Then Throw New VelratoWebRejection("WEB_DUPLICATE_LINE",
+                Then Throw New SilaWebRejection("WEB_DUPLICATE_LINE",
                                                 linePrefix & "line_id")
 
             Dim itemId As Integer = Id(line, "item_id", linePrefix & "item_id",
@@ -364,7 +364,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 Continue For
             End If
             If Decimal.Compare(quantity, 0D) <= 0 Then _
-                Throw New VelratoWebRejection("WEB_QUANTITY_REQUIRED",
+                Throw New SilaWebRejection("WEB_QUANTITY_REQUIRED",
                                             linePrefix & "quantity")
             ' Only an explicitly sent zero price can be a kept free line.
             Dim keptFree As Boolean = Not blankPrice AndAlso
@@ -378,7 +378,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             If Decimal.Compare(linePrice, 0D) <= 0 AndAlso Not keptFree _
                 AndAlso Not blankPrice AndAlso Not workOrder _
                 AndAlso Not desktopRequestActive _
-                Then Throw New VelratoWebRejection("WEB_PRICE_REQUIRED",
+                Then Throw New SilaWebRejection("WEB_PRICE_REQUIRED",
                                                 linePrefix & "price")
 
             ' UnitKmia>0 in the filter means unitFactor is always positive, so the purchase cost
@@ -400,13 +400,13 @@ Partial Public NotInheritable Class VelratoWebRequests
                 "WHERE i.ItemID=@i AND u.UnitID=@u AND ISNULL(i.Del,0)=0 " &
                 "AND u.UnitKmia>0", "@i", itemId, "@u", unitId)
             If state.Rows.Count <> 1 _
-                Then Throw New VelratoWebRejection("WEB_ITEM_OR_UNIT_UNAVAILABLE",
+                Then Throw New SilaWebRejection("WEB_ITEM_OR_UNIT_UNAVAILABLE",
                                                  linePrefix & "item_id")
             Dim itemState As DataRow = state.Rows(0)
             If Convert.ToInt64(itemState("StopMovement")) = 1 _
                 AndAlso Not DesktopWaits("WEB_ITEM_MOVEMENT_STOPPED",
                                          linePrefix & "item_id") _
-                Then Throw New VelratoWebRejection("WEB_ITEM_MOVEMENT_STOPPED",
+                Then Throw New SilaWebRejection("WEB_ITEM_MOVEMENT_STOPPED",
                                                  linePrefix & "item_id")
             Dim hasSlahia As Boolean = Convert.ToInt64(itemState("HasExpiry")) <> 0
             ' Expiry: an explicit date, or the nearest lot in the store for a required one.
@@ -421,12 +421,12 @@ Partial Public NotInheritable Class VelratoWebRequests
             End If
             If Present(line, "expiry") AndAlso Not expiryNotApplicable Then
                 If Not hasSlahia _
-                    Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE",
+                    Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE",
                                                      linePrefix & "expiry")
                 If Not expiryEnabled.HasValue _
                     Then expiryEnabled = ExpiryDatesEnabled(c, tx)
                 If Not expiryEnabled.Value _
-                    Then Throw New VelratoWebRejection("WEB_EXPIRY_NOT_ENABLED",
+                    Then Throw New SilaWebRejection("WEB_EXPIRY_NOT_ENABLED",
                                                      linePrefix & "expiry")
                 expiry = DateOf(line, "expiry", linePrefix & "expiry", True)
             ElseIf hasSlahia AndAlso kind <> 2 Then
@@ -455,7 +455,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 ' desktop request still has them read.
                 If Not hasSerial OrElse Not serialsLicensed.Value Then
                     If Not desktopRequestActive _
-                        Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE",
+                        Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE",
                                                         linePrefix & "serials")
                 End If
                 serials = SerialsOf(line, linePrefix, seenSerials)
@@ -480,7 +480,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             If kind = 1 AndAlso Convert.ToInt64(itemState("StopPay")) <> 0 _
                 AndAlso Not DesktopWaits("WEB_ITEM_SALE_STOPPED",
                                          linePrefix & "item_id") _
-                Then Throw New VelratoWebRejection("WEB_ITEM_SALE_STOPPED",
+                Then Throw New SilaWebRejection("WEB_ITEM_SALE_STOPPED",
                                                  linePrefix & "item_id")
 
             ' 10b) The item must belong to the book's item scope.
@@ -491,7 +491,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                        "@i", itemId) = 0) _
                     AndAlso Not DesktopWaits("WEB_ITEM_OUTSIDE_BOOK",
                                              linePrefix & "item_id") _
-                    Then Throw New VelratoWebRejection("WEB_ITEM_OUTSIDE_BOOK",
+                    Then Throw New SilaWebRejection("WEB_ITEM_OUTSIDE_BOOK",
                                                      linePrefix & "item_id")
             End If
 
@@ -508,7 +508,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 Not DesktopSlabRepeatAllowed(line) AndAlso Not seenItemKeys.Add(lineKeyItem) AndAlso
                 Not DesktopWaits("WEB_ITEM_REPEATED",
                                  linePrefix & "item_id") _
-                Then Throw New VelratoWebRejection("WEB_ITEM_REPEATED",
+                Then Throw New SilaWebRejection("WEB_ITEM_REPEATED",
                                                  linePrefix & "item_id")
 
             ' 12) Serial count against the quantity in base units.
@@ -522,7 +522,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                                       "WHERE ItemIDNumber=@n", "@n", nativeId),
                        0))
                 If Decimal.Compare(rowCount, quantity * unitFactor) > 0 _
-                    Then Throw New VelratoWebRejection("WEB_SERIAL_COUNT",
+                    Then Throw New SilaWebRejection("WEB_SERIAL_COUNT",
                                                     linePrefix & "serials")
                 If Decimal.Compare(rowCount, quantity * unitFactor) <> 0 _
                     Then serialMismatches.Add(linePrefix & "serials")
@@ -530,22 +530,22 @@ Partial Public NotInheritable Class VelratoWebRequests
 
             ' 13) Price against the book's price rule.
             If blankPrice AndAlso PriceIsFree(user, itemState) _
-                Then Throw New VelratoWebRejection("WEB_PRICE_REQUIRED",
+                Then Throw New SilaWebRejection("WEB_PRICE_REQUIRED",
                                                  linePrefix & "price")
             If Not keptFree AndAlso Not PriceIsFree(user, itemState) Then
                 If Not priceRule.Supported _
-                    Then Throw New VelratoWebRejection(
+                    Then Throw New SilaWebRejection(
                         "WEB_PRICE_TYPE_UNSUPPORTED", linePrefix & "price")
                 Dim expectedPrice As Decimal? = ExpectedUnitPrice(c, tx, kind,
                     priceRule, itemState, itemId, unitId, unitFactor,
                     currencyId, rate, taqreep)
                 If Not expectedPrice.HasValue _
-                    Then Throw New VelratoWebRejection("WEB_PRICE_TYPE_UNSUPPORTED",
+                    Then Throw New SilaWebRejection("WEB_PRICE_TYPE_UNSUPPORTED",
                                                     linePrefix & "price")
                 If blankPrice Then
                     If Decimal.Compare(expectedPrice.Value, 0D) <= 0 AndAlso
                         Not desktopRequestActive _
-                        Then Throw New VelratoWebRejection("WEB_PRICE_REQUIRED",
+                        Then Throw New SilaWebRejection("WEB_PRICE_REQUIRED",
                                                          linePrefix & "price")
                     linePrice = expectedPrice.Value
                 End If
@@ -556,10 +556,10 @@ Partial Public NotInheritable Class VelratoWebRequests
                         OrElse Not user.Can("sales.showprice.access") Then
                         ' Offline, the submitted price is kept and the line goes to review.
                         If Not offline _
-                            Then Throw New VelratoWebRejection(
+                            Then Throw New SilaWebRejection(
                                 "WEB_PRICE_NOT_ALLOWED", linePrefix & "price")
                         ' Offline corrections are held for review.
-                        review.Add(New VelratoWebRejection(
+                        review.Add(New SilaWebRejection(
                                 "WEB_PRICE_NOT_ALLOWED", linePrefix & "price"))
                     End If
                 End If
@@ -587,7 +587,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' Reached only when every line was dropped as negative.
         If draft.Items.Count = 0 _
             AndAlso items.Count > 0 _
-            Then Throw New VelratoWebRejection(DesktopNegativeLineCode, "lines")
+            Then Throw New SilaWebRejection(DesktopNegativeLineCode, "lines")
 
         RequireWebSafeLines(c, tx, user, sheetRow, draft,
                             Id(body, "document_id", "document_id", False),
@@ -598,7 +598,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             Function(l) l.LineTotal), 3)
         If Decimal.Compare(draft.Discount, subTotal) > 0 _
             AndAlso Not DesktopWaits("WEB_DISCOUNT_EXCEEDS_LIMIT", "discount") _
-            Then Throw New VelratoWebRejection("WEB_DISCOUNT_EXCEEDS_LIMIT",
+            Then Throw New SilaWebRejection("WEB_DISCOUNT_EXCEEDS_LIMIT",
                                              "discount")
         ' The discount percent is checked against the user's limit: 15 on a subtotal of 100 is
         ' 15%, refused at a limit of 10. A limit of exactly 100 skips this.
@@ -609,7 +609,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             AndAlso Decimal.Compare(draft.Discount / subTotal * 100D,
                     user.MaxDiscountPercent) > 0 _
             AndAlso Not DesktopWaits("WEB_DISCOUNT_EXCEEDS_LIMIT", "discount") _
-            Then Throw New VelratoWebRejection("WEB_DISCOUNT_EXCEEDS_LIMIT",
+            Then Throw New SilaWebRejection("WEB_DISCOUNT_EXCEEDS_LIMIT",
                                              "discount")
 
         ' The net is converted with rate before being compared with the party's balance.
@@ -623,8 +623,8 @@ Partial Public NotInheritable Class VelratoWebRequests
             ' A negative limit is a floor: balance -100 minus 50 at rate 2 gives -200, below a
             ' limit of -150.
             If Not offline _
-                Then Throw New VelratoWebRejection("WEB_CREDIT_LIMIT", "account_id")
-            review.Add(New VelratoWebRejection("WEB_CREDIT_LIMIT", "account_id"))
+                Then Throw New SilaWebRejection("WEB_CREDIT_LIMIT", "account_id")
+            review.Add(New SilaWebRejection("WEB_CREDIT_LIMIT", "account_id"))
         End If
 
         Dim approve As Boolean = False
@@ -664,7 +664,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                             Dim blocked As Integer = draft.Items.FindIndex(
                                 Function(l) l.ItemId = shortItem _
                                     AndAlso shortStore = storeId)
-                            Dim shortage As New VelratoWebRejection("WEB_INSUFFICIENT_STOCK",
+                            Dim shortage As New SilaWebRejection("WEB_INSUFFICIENT_STOCK",
                                 "lines[" & blocked.ToString(
                                 CultureInfo.InvariantCulture) & "].quantity")
                             If Not offline Then Throw shortage
@@ -682,9 +682,9 @@ Partial Public NotInheritable Class VelratoWebRequests
                     Decimal.Round(spent * rate, 3),
                     Convert.ToDecimal(tree("CustomerMaxMelsavel"))) > 0 Then
                 If Not offline _
-                    Then Throw New VelratoWebRejection("WEB_CREDIT_LIMIT",
+                    Then Throw New SilaWebRejection("WEB_CREDIT_LIMIT",
                                                     "account_id")
-                review.Add(New VelratoWebRejection(
+                review.Add(New SilaWebRejection(
                     "WEB_CREDIT_LIMIT", "account_id"))
             End If
             ' Gift lines are added after the stock check, so their quantities are not part of it.
@@ -705,7 +705,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                        VelratoPermissionCatalog.DocumentPermissionKey(kind, "approve"),
                        "intent")
                 If Not CanPostFromWeb(c, tx, kind, realSheet) _
-                    Then Throw New VelratoWebRejection("WEB_APPROVE_IN_DESKTOP",
+                    Then Throw New SilaWebRejection("WEB_APPROVE_IN_DESKTOP",
                                                     "intent")
             End If
             ' A false intent holds the invoice even when the user may post.
@@ -725,7 +725,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 OrElse Decimal.Compare(cardCash, spent) > 0 _
                 OrElse (cardMode = "mixed" AndAlso
                         Decimal.Compare(cardCash, spent) >= 0) _
-                Then Throw New VelratoWebRejection("WEB_CARD_AMOUNT_INVALID",
+                Then Throw New SilaWebRejection("WEB_CARD_AMOUNT_INVALID",
                                                 "payment.card_amount")
         End If
 
@@ -737,7 +737,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' throw here.
         If approve AndAlso serialMismatches.Count > 0 _
             AndAlso Not user.Can("sales.skipserial.access") _
-            Then Throw New VelratoWebRejection("WEB_SERIAL_COUNT",
+            Then Throw New SilaWebRejection("WEB_SERIAL_COUNT",
                                             serialMismatches(0))
 
         ' 15) Maintenance contracts.

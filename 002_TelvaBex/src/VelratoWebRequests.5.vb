@@ -60,19 +60,19 @@ Partial Public NotInheritable Class VelratoWebRequests
                                       invoiceSerials As HashSet(Of String)) As List(Of String)
         Dim arr = TryCast(line("serials"), JArray)
         ' The serials array is required and holds at most 10000 entries.
-        If arr Is Nothing OrElse arr.Count > 10000 Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", path & "serials")
+        If arr Is Nothing OrElse arr.Count > 10000 Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", path & "serials")
         Dim rows As New List(Of String)
         For i = 0 To arr.Count - 1
             Dim token = arr(i)
             Dim loc = path & "serials[" & i.ToString(CultureInfo.InvariantCulture) & "]"
-            If token.Type <> JTokenType.String Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", loc)
+            If token.Type <> JTokenType.String Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", loc)
             Dim value = CStr(token).Trim()
             ' Each serial is trimmed and must be 1 to 200 characters; the cap reuses
             ' ImportMaxDocumentRows.
-            If value = "" OrElse value.Length > ImportMaxDocumentRows Then Throw New VelratoWebRejection("WEB_TEXT_INVALID", loc)
+            If value = "" OrElse value.Length > ImportMaxDocumentRows Then Throw New SilaWebRejection("WEB_TEXT_INVALID", loc)
             ' The set is shared across the whole invoice, so the same serial on two lines is a
             ' duplicate; values added before a rejection stay in the set.
-            If Not invoiceSerials.Add(value) Then Throw New VelratoWebRejection("WEB_SERIAL_DUPLICATE", loc)
+            If Not invoiceSerials.Add(value) Then Throw New SilaWebRejection("WEB_SERIAL_DUPLICATE", loc)
             rows.Add(value)
         Next
         Return rows
@@ -87,7 +87,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim claims = request IsNot Nothing AndAlso (kind = 8 OrElse kind = 9)
         Allow(body, "", ReceiptFieldNames(claims))
         Dim create = VelratoPermissionCatalog.ReceiptPermissionKey(kind, "create")
-        If create = "" Then Throw New VelratoWebRejection("WEB_PERMISSION_DENIED", "")
+        If create = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
         ' Both rights are demanded before the offline duplicate lookup, so replaying an earlier
         ' submission still needs create and approve rights.
         DemandKind(user, create)
@@ -102,13 +102,13 @@ Partial Public NotInheritable Class VelratoWebRequests
         End If
         ResolveHeaderRef(c, tx, request, body, offline, "account_ref")
         ResolveHeaderRef(c, tx, request, body, offline, "party_ref")
-        Dim treeTail = New List(Of VelratoWebRejection)
+        Dim treeTail = New List(Of SilaWebRejection)
         ' Only desktop rows collect review reasons into treeTail; other requests pass no list.
         Dim draft = PrepareReceipt(c, tx, user, body, kind, 0, Nothing, If(IsDesktopRow(request), treeTail, Nothing))
         TakeDesktopLaneReasons(treeTail)
         Dim replay = DesktopReceiptReplay(c, tx, request, body, draft, treeTail)
         Dim dimensions = ResolveDimensions(c, tx, user, body, "", Nothing)
-        Dim amountTail = New List(Of VelratoWebRejection)
+        Dim amountTail = New List(Of SilaWebRejection)
         TakeDesktopLaneReasons(amountTail)
         treeTail.AddRange(amountTail)
         DesktopReceiptShiftReview(c, tx, user, treeTail)
@@ -136,7 +136,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         TagReceipt(c, tx, saved.DocumentType, saved.EsalID, saved.QaidID, dimensions, False)
         ' Settlements are gathered only for desktop rows and are stored with the offline
         ' completion.
-        Dim settlements As List(Of VelratoReceiptCurrencySettlement) = If(IsDesktopRow(request), New List(Of VelratoReceiptCurrencySettlement), Nothing)
+        Dim settlements As List(Of SilaReceiptCurrencySettlement) = If(IsDesktopRow(request), New List(Of SilaReceiptCurrencySettlement), Nothing)
         ApplyReceiptCurrency(c, tx, draft, saved, settlements)
         If heldOpen Then PreserveReceiptDraft(c, tx, saved.DocumentType, saved.EsalID, saved.QaidID, BaseCurrency(c, tx))
         Dim result As New Outcome With {
@@ -153,7 +153,7 @@ Partial Public NotInheritable Class VelratoWebRequests
     Private Shared Sub ApplyReceiptCurrency(c As SqlConnection, tx As SqlTransaction,
                                             draft As VelratoReceiptEntryDraft,
                                             saved As VelratoReceiptEntrySaveResult,
-                                            Optional settlements As List(Of VelratoReceiptCurrencySettlement) = Nothing)
+                                            Optional settlements As List(Of SilaReceiptCurrencySettlement) = Nothing)
         Dim currencyRights As Boolean
         ' A failed license check means no multi-currency rights.
         Try
@@ -168,7 +168,7 @@ Partial Public NotInheritable Class VelratoWebRequests
     Private Shared Sub DemandReceiptApprove(user As WebUser, kind As Integer)
         Dim key = VelratoPermissionCatalog.ReceiptPermissionKey(kind, "approve")
         ' A kind with no approve key is refused outright.
-        If key = "" Then Throw New VelratoWebRejection("WEB_PERMISSION_DENIED", "kind")
+        If key = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "kind")
         Demand(user, key, "kind")
     End Sub
 
@@ -176,16 +176,16 @@ Partial Public NotInheritable Class VelratoWebRequests
                                            user As WebUser, body As JObject,
                                            kind As Integer, fixedSheet As Integer,
                                            defaults As EditDefaults,
-                                           Optional review As List(Of VelratoWebRejection) = Nothing) As VelratoReceiptEntryDraft
+                                           Optional review As List(Of SilaWebRejection) = Nothing) As VelratoReceiptEntryDraft
         Dim sheetId = Id(body, "sheet_id", "sheet_id", fixedSheet > 0)
         ' A sheet other than the fixed sheet is refused.
-        If fixedSheet > 0 AndAlso sheetId <> fixedSheet Then Throw New VelratoWebRejection("WEB_SHEET_NOT_ALLOWED", "sheet_id")
+        If fixedSheet > 0 AndAlso sheetId <> fixedSheet Then Throw New SilaWebRejection("WEB_SHEET_NOT_ALLOWED", "sheet_id")
         Dim sheetRow = Sheet(c, tx, user, sheetId, kind)
         Dim resolvedSheetId = CInt(sheetRow("SheetID"))
         Dim account = SubLedgerAccount(c, tx, user, body, "", True, True)
-        If account <= 0 Then Throw New VelratoWebRejection("WEB_ACCOUNT_REQUIRED", "account_id")
+        If account <= 0 Then Throw New SilaWebRejection("WEB_ACCOUNT_REQUIRED", "account_id")
         ' Sheets with ChEsalSarfDriver set to 1 are refused on this path.
-        If NumberOf(sheetRow, "ChEsalSarfDriver") = 1 Then Throw New VelratoWebRejection("WEB_SHEET_IN_DESKTOP", "sheet_id")
+        If NumberOf(sheetRow, "ChEsalSarfDriver") = 1 Then Throw New SilaWebRejection("WEB_SHEET_IN_DESKTOP", "sheet_id")
         ' An account accepted by the desktop lane skips the receipt-account rule.
         If Not DesktopAccountAccepted(c, tx, account, "account_id") Then
             RequireReceiptAccount(c, tx, sheetRow, kind, account, user.Can("accounting.showalltree.access"))
@@ -199,7 +199,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             If Not desktopRequestActive OrElse requestedBox <> UserCardBox(c, tx, user) Then Demand(user, "receipts.changecashbox.access", "cashbox_id")
             cashBox = requestedBox
         End If
-        If cashBox <= 0 Then Throw New VelratoWebRejection("WEB_CASHBOX_NOT_ALLOWED", "cashbox_id")
+        If cashBox <= 0 Then Throw New SilaWebRejection("WEB_CASHBOX_NOT_ALLOWED", "cashbox_id")
         If Not DesktopAccountAccepted(c, tx, cashBox, "cashbox_id") Then
             RequireCashSideAccount(c, tx, user, sheetRow, kind, cashBox,
                                    defaults IsNot Nothing AndAlso defaults.CashBoxID = cashBox)
@@ -212,7 +212,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim amountValue = Amount(body, "amount", "amount", True)
         ' A zero or negative amount passes only for a desktop request that also carries a positive
         ' discount; every other request needs a positive amount.
-        If amountValue <= 0 AndAlso (Not desktopRequestActive OrElse Amount(body, "discount", "discount", False) <= 0) Then Throw New VelratoWebRejection("WEB_AMOUNT_REQUIRED", "amount")
+        If amountValue <= 0 AndAlso (Not desktopRequestActive OrElse Amount(body, "discount", "discount", False) <= 0) Then Throw New SilaWebRejection("WEB_AMOUNT_REQUIRED", "amount")
         Dim discount = Amount(body, "discount", "discount", False)
         Dim debitCenter = Convert.ToInt32(NumberOf(sheetRow, "EsalTreeCostID_ma"))
         Dim creditCenter = Convert.ToInt32(NumberOf(sheetRow, "EsalTreeCostID_da"))
@@ -226,7 +226,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ResolveSideCostCenters(c, tx, user, body, debitCenter, creditCenter)
         ' The same account on both sides with the same centre is refused unless a desktop request
         ' waits on that reason.
-        If account = cashBox AndAlso debitCenter = creditCenter AndAlso Not DesktopWaits(DesktopSameAccountCode, "account_id") Then Throw New VelratoWebRejection("WEB_ACCOUNT_UNAVAILABLE", "account_id")
+        If account = cashBox AndAlso debitCenter = creditCenter AndAlso Not DesktopWaits(DesktopSameAccountCode, "account_id") Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", "account_id")
         RequireCostCenter(c, tx, user, debitCenter <= 0 OrElse creditCenter <= 0, "sheet_id")
         RequireReceiptCeiling(c, tx, user, kind, account, currency, rate, amountValue, review)
         RequireRestaurantReceiptLimit(c, tx, user, kind, account, amountValue, review)
@@ -269,7 +269,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             Demand(user, "accounting.changecostcenter.access", names(i))
             ' A zero request clears the side without the existence check; hidden centres count
             ' only for users with the show-cost-centres right.
-            If requested > 0 AndAlso CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblTreeCost WHERE TreeCostID=@t AND ISNULL(Del,0)<>1 AND (ISNULL(HideTreeCost,0)=0 OR @h=1)", "@t", requested, "@h", If(user.Can("accounting.showcostcenters.access"), 1, 0)) <> 1 Then Throw New VelratoWebRejection("WEB_COST_CENTER_UNAVAILABLE", names(i))
+            If requested > 0 AndAlso CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblTreeCost WHERE TreeCostID=@t AND ISNULL(Del,0)<>1 AND (ISNULL(HideTreeCost,0)=0 OR @h=1)", "@t", requested, "@h", If(user.Can("accounting.showcostcenters.access"), 1, 0)) <> 1 Then Throw New SilaWebRejection("WEB_COST_CENTER_UNAVAILABLE", names(i))
             If i = 0 Then debitCenter = requested Else creditCenter = requested
             changed(i) = requested > 0
         Next
@@ -279,8 +279,8 @@ Partial Public NotInheritable Class VelratoWebRequests
         If changed(1) AndAlso debitCenter <= 0 Then debitCenter = creditCenter
     End Sub
 
-    Private Shared Function AccountTxnRightsOf(c As SqlConnection, tx As SqlTransaction, user As WebUser) As VelratoAccountTxnRights
-        Dim rights As New VelratoAccountTxnRights
+    Private Shared Function AccountTxnRightsOf(c As SqlConnection, tx As SqlTransaction, user As WebUser) As SilaAccountTxnRights
+        Dim rights As New SilaAccountTxnRights
         For Each receiptKind In {8, 9, 12}
             Dim createKey = VelratoPermissionCatalog.ReceiptPermissionKey(receiptKind, "create")
             Dim approveKey = VelratoPermissionCatalog.ReceiptPermissionKey(receiptKind, "approve")
@@ -312,26 +312,26 @@ Partial Public NotInheritable Class VelratoWebRequests
 
     Private Shared Function SignedAmount(j As JObject, name As String, field As String) As Decimal
         Dim token = j(name)
-        If token Is Nothing OrElse token.Type = JTokenType.Null Then Throw New VelratoWebRejection("WEB_AMOUNT_REQUIRED", field)
+        If token Is Nothing OrElse token.Type = JTokenType.Null Then Throw New SilaWebRejection("WEB_AMOUNT_REQUIRED", field)
         Dim value As Decimal
         If token.Type = JTokenType.String Then
             ' Strings accept only an optional sign and a decimal point in invariant form, so
             ' "1,000" and "1e3" are refused.
-            If Not Decimal.TryParse(CStr(token), NumberStyles.AllowLeadingSign Or NumberStyles.AllowDecimalPoint, CultureInfo.InvariantCulture, value) Then Throw New VelratoWebRejection("WEB_AMOUNT_INVALID", field)
+            If Not Decimal.TryParse(CStr(token), NumberStyles.AllowLeadingSign Or NumberStyles.AllowDecimalPoint, CultureInfo.InvariantCulture, value) Then Throw New SilaWebRejection("WEB_AMOUNT_INVALID", field)
         ElseIf token.Type = JTokenType.Integer OrElse token.Type = JTokenType.Float Then
             value = Newtonsoft.Json.Linq.Extensions.Value(Of Decimal)(token)
         Else
-            Throw New VelratoWebRejection("WEB_AMOUNT_INVALID", field)
+            Throw New SilaWebRejection("WEB_AMOUNT_INVALID", field)
         End If
         ' Zero is refused, but negative values pass.
-        If value = 0D Then Throw New VelratoWebRejection("WEB_AMOUNT_REQUIRED", field)
+        If value = 0D Then Throw New SilaWebRejection("WEB_AMOUNT_REQUIRED", field)
         ' At most three decimals and a magnitude up to 999999999999. For example, 12.345 passes
         ' and 12.3456 fails.
-        If value <> Decimal.Round(value, 3) OrElse Math.Abs(value) > 999999999999D Then Throw New VelratoWebRejection("WEB_AMOUNT_INVALID", field)
+        If value <> Decimal.Round(value, 3) OrElse Math.Abs(value) > 999999999999D Then Throw New SilaWebRejection("WEB_AMOUNT_INVALID", field)
         Return value
     End Function
 
-    Private Shared Function AccountTxnRefusal(code As String) As VelratoWebRejection
+    Private Shared Function AccountTxnRefusal(code As String) As SilaWebRejection
         Dim field = ""
         ' Codes without a mapping, such as HIDDEN or CEILING, get an empty field.
         Select Case code
@@ -351,9 +351,9 @@ Partial Public NotInheritable Class VelratoWebRequests
                  "CURRENCY", "NATURE", "COST_CENTER", "PROJECT", "CEILING", "RESTAURANT", "RIGHTS",
                  "NO_BOOK", "NATURAL_SIDE", "ALLOCATOR", "SCHEMA", "AUTHORITY_NOT_AVAILABLE",
                  "PERMISSION_DENIED", "INVALID_BRANCH"
-                Return New VelratoWebRejection("WEB_ACCTXN_" & code, field)
+                Return New SilaWebRejection("WEB_ACCTXN_" & code, field)
             Case Else
-                Return New VelratoWebRejection("WEB_ACCTXN_REFUSED", field)
+                Return New SilaWebRejection("WEB_ACCTXN_REFUSED", field)
         End Select
     End Function
 

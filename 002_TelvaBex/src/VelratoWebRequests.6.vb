@@ -57,14 +57,14 @@ Partial Public NotInheritable Class VelratoWebRequests
             "@d", documentId, "@s", sheetId)
         ' A row flagged Del=1 is reported with the same code as a missing row.
         If header.Rows.Count <> 1 OrElse NumberOf(header.Rows(0), "Del") = 1D Then _
-            Throw New VelratoWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
+            Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
         Dim row As DataRow = header.Rows(0)
         DemandBranchVisible(c, tx, user, row)
         DemandClassifiedLevel(user, row)
         DemandInvoiceVisible(c, tx, user, row)
         Dim sheetRow As DataRow = Sheet(c, tx, user, sheetId, 14)
         Dim key As String = VelratoPermissionCatalog.DocumentPermissionKey(14L, action)
-        If key = "" Then Throw New VelratoWebRejection("WEB_PERMISSION_DENIED", "kind")
+        If key = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "kind")
         Demand(user, key, "kind")
         ' Waiting is true only for DocumentWait=1. Any other value, including NULL read as 0, is
         ' treated as posted.
@@ -78,12 +78,12 @@ Partial Public NotInheritable Class VelratoWebRequests
         Return target
     End Function
 
-    Private Shared Function ManufacturingRequest(c As SqlConnection, tx As SqlTransaction, user As WebUser, t As DocTarget, expectedWait As Integer, wait As Integer, snapshot As String, token As String) As VelratoInvoicePostingRequest
+    Private Shared Function ManufacturingRequest(c As SqlConnection, tx As SqlTransaction, user As WebUser, t As DocTarget, expectedWait As Integer, wait As Integer, snapshot As String, token As String) As SilaInvoicePostingRequest
         ' Re-read instead of using t.Header, so the request carries the header as it stands inside
         ' this transaction. Rows(0) throws if the row is gone.
         Dim currentHeader As DataRow = VelratoStoreRepository.Table(c, tx,
             "SELECT * FROM dbo.TblFatora WHERE FatoraID=@d AND DocumentType=@s", "@d", t.DocumentID, "@s", t.SheetID).Rows(0)
-        Dim request As New VelratoInvoicePostingRequest() With {
+        Dim request As New SilaInvoicePostingRequest() With {
             .FatoraID = t.DocumentID, .SheetID = t.SheetID, .FormType = 14,
             .ExpectedDocumentSnapshot = snapshot, .ExpectedDocumentWait = expectedWait, .DocumentWait = wait,
             .BaseCurrencyID = Convert.ToInt64(NumberOf(ProgRow(c, tx, user), "CurrID")),
@@ -113,7 +113,7 @@ Partial Public NotInheritable Class VelratoWebRequests
     Private Shared Function ApproveManufacturing(c As SqlConnection, tx As SqlTransaction, user As WebUser, body As JObject) As Outcome
         Allow(body, "", ActionFields.Concat(New String() {"confirm"}).ToArray())
         Dim target As DocTarget = LoadManufacturingTarget(c, tx, user, body, "approve")
-        If Not target.Waiting Then Throw New VelratoWebRejection("WEB_ALREADY_POSTED", "document_id")
+        If Not target.Waiting Then Throw New SilaWebRejection("WEB_ALREADY_POSTED", "document_id")
         Dim confirm As Boolean = OptionalBool(body, "confirm", "confirm")
         Dim skipped As Boolean = False
         Dim qaidId As Long = 0
@@ -152,7 +152,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' An edit of a posted document always re-approves it, so an explicit request to save it as
         ' a draft is refused.
         If entryIntent.HasValue AndAlso Not entryIntent.Value AndAlso Not target.Waiting Then _
-            Throw New VelratoWebRejection("WEB_EXPLICIT_APPROVAL_REQUIRED", "intent")
+            Throw New SilaWebRejection("WEB_EXPLICIT_APPROVAL_REQUIRED", "intent")
         DemandStamp(c, tx, "v1_core_invoice_stamp", target.SheetID, target.DocumentID, body)
         Dim postKey As String = VelratoPermissionCatalog.DocumentPermissionKey(target.Kind, "approve")
         Dim postAllowed As Boolean = CanPostFromWeb(c, tx, target.Kind, target.SheetID)
@@ -161,7 +161,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' others through the unpost service. In both cases the save then approves it again.
         If Not target.Waiting Then
             If Not postAllowed Then _
-                Throw New VelratoWebRejection("WEB_EDIT_POSTED_IN_DESKTOP", "document_id")
+                Throw New SilaWebRejection("WEB_EDIT_POSTED_IN_DESKTOP", "document_id")
             Demand(user, postKey, intent)
             If IsOrderKind(target.Kind) Then
                 VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET DocumentWait=1 WHERE FatoraID=@d AND DocumentType=@s",
@@ -172,7 +172,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             approveEditedDocument = True
         ElseIf requested Then
             If Not postAllowed Then _
-                Throw New VelratoWebRejection("WEB_APPROVE_IN_DESKTOP", intent)
+                Throw New SilaWebRejection("WEB_APPROVE_IN_DESKTOP", intent)
             Demand(user, postKey, intent)
             approveEditedDocument = True
         End If
@@ -185,7 +185,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' Waiting documents can always be deleted here. Posted ones only where the sheet allows
         ' web posting.
         If Not target.Waiting AndAlso Not CanPostFromWeb(c, tx, target.Kind, target.SheetID) Then _
-            Throw New VelratoWebRejection("WEB_DELETE_POSTED_IN_DESKTOP", "document_id")
+            Throw New SilaWebRejection("WEB_DELETE_POSTED_IN_DESKTOP", "document_id")
         DemandInvoiceMutable(c, tx, target, False)
         DemandStamp(c, tx, "v1_core_invoice_stamp", target.SheetID, target.DocumentID, body)
         VelratoInvoiceEntryService.DeleteWebLegacyDocument(c, tx, target.SheetID,
@@ -199,9 +199,9 @@ Partial Public NotInheritable Class VelratoWebRequests
     Private Shared Function ApproveStockDocument(c As SqlConnection, tx As SqlTransaction, user As WebUser, body As JObject) As Outcome
         Allow(body, "", ActionFields)
         Dim target As DocTarget = LoadInvoiceTarget(c, tx, user, body, "approve")
-        If Not target.Waiting Then Throw New VelratoWebRejection("WEB_ALREADY_POSTED", "document_id")
+        If Not target.Waiting Then Throw New SilaWebRejection("WEB_ALREADY_POSTED", "document_id")
         If Not CanPostFromWeb(c, tx, target.Kind, target.SheetID) Then _
-            Throw New VelratoWebRejection("WEB_APPROVE_IN_DESKTOP", "document_id")
+            Throw New SilaWebRejection("WEB_APPROVE_IN_DESKTOP", "document_id")
         DemandInvoiceMutable(c, tx, target, False)
         DemandStamp(c, tx, "v1_core_invoice_stamp", target.SheetID, target.DocumentID, body)
         ' Kinds 4, 10 and 15 take stock out. Balances may have moved since the draft was saved, so
@@ -249,7 +249,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                     "SELECT ISNULL(SUM(StoreMelsavel),0) FROM dbo.TblStoreItem WITH(UPDLOCK,HOLDLOCK) WHERE ItemID=@i AND StoreID=@st",
                     "@i", line("ItemID"), "@st", line("StoreID")), CultureInfo.InvariantCulture)
                 If available < Convert.ToDecimal(line("Qty"), CultureInfo.InvariantCulture) Then _
-                    Throw New VelratoWebRejection("WEB_INSUFFICIENT_STOCK", "lines")
+                    Throw New SilaWebRejection("WEB_INSUFFICIENT_STOCK", "lines")
             Next
         End If
     End Sub
@@ -270,7 +270,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                     "SELECT ISNULL(SUM(StoreMelsavel),0) FROM dbo.TblStoreItem WITH(UPDLOCK,HOLDLOCK) WHERE ItemID=@i AND StoreID=@st",
                     "@i", line("ItemID"), "@st", line("StoreID")), CultureInfo.InvariantCulture)
                 If available < Convert.ToDecimal(line("Qty"), CultureInfo.InvariantCulture) Then _
-                    Throw New VelratoWebRejection("WEB_INSUFFICIENT_STOCK", "lines")
+                    Throw New SilaWebRejection("WEB_INSUFFICIENT_STOCK", "lines")
             Next
         End If
         Dim treeId As Integer = Convert.ToInt32(NumberOf(header, "TreeID"))
@@ -288,7 +288,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 ' A limit of 0 means unlimited. Example: balance 800 plus net 300 gives 1100,
                 ' which exceeds a limit of 1000 and is rejected.
                 If maximum > 0D AndAlso Convert.ToDecimal(credit.Rows(0)("TreeMelsavel"), CultureInfo.InvariantCulture) + NumberOf(header, "FatoraAlsafy") > maximum Then _
-                    Throw New VelratoWebRejection("WEB_CREDIT_LIMIT", "account_id")
+                    Throw New SilaWebRejection("WEB_CREDIT_LIMIT", "account_id")
             End If
         End If
     End Sub
@@ -303,7 +303,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             "SELECT e.*,s.DocumentType AS FormType FROM dbo.TblEsal e WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblSheet s ON s.SheetID=e.DocumentType WHERE e.EsalID=@d AND e.DocumentType=@s",
             "@d", documentId, "@s", sheetId)
         If header.Rows.Count <> 1 OrElse NumberOf(header.Rows(0), "Del") = 1D Then _
-            Throw New VelratoWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
+            Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
         Dim row As DataRow = header.Rows(0)
         DemandBranchVisible(c, tx, user, row)
         DemandClassifiedLevel(user, row)
@@ -312,13 +312,13 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' set, so a direct kind 12 request is rejected here.
         If kind <> 8 AndAlso kind <> 9 AndAlso
            kind <> 19 AndAlso kind <> 20 AndAlso
-           (kind <> 12 OrElse Not batchApproveActive) Then Throw New VelratoWebRejection("WEB_KIND_NOT_AVAILABLE", "document_id")
+           (kind <> 12 OrElse Not batchApproveActive) Then Throw New SilaWebRejection("WEB_KIND_NOT_AVAILABLE", "document_id")
         DemandReceiptVisible(c, tx, user, row, kind)
         Dim sheetRow As DataRow = Sheet(c, tx, user, sheetId, kind)
         DemandFromWeb(c, tx, sheetId, documentId, LockFamilyReceipt)
         ' The permission key depends on whether the receipt is still waiting.
         Dim key As String = StateAwareKey(Function(operation As String) VelratoPermissionCatalog.ReceiptPermissionKey(kind, operation), action, NumberOf(row, "DocumentWait") = 1D)
-        If key = "" Then Throw New VelratoWebRejection("WEB_PERMISSION_DENIED", "kind")
+        If key = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "kind")
         Demand(user, key, "kind")
         Dim target As New DocTarget() With {.SheetID = sheetId, .DocumentID = documentId, .Kind = kind, .Header = row, .SheetRow = sheetRow,
             .QaidID = Convert.ToInt64(NumberOf(row, "QaidID")), .SaveUser = Convert.ToInt64(NumberOf(row, "SaveUser")),
@@ -336,20 +336,20 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' A receipt with no journal is treated as locked. When editing, a posted receipt is locked
         ' as well.
         If t.QaidID <= 0 OrElse (editing AndAlso Not t.Waiting) Then _
-            Throw New VelratoWebRejection(BranchDocLockedCode, "document_id")
+            Throw New SilaWebRejection(BranchDocLockedCode, "document_id")
         ' Any nonzero link to an invoice, expense, item, work order or entry blocks the change.
         ' Columns missing from the table are skipped.
         For Each field As String In {"FatoraID", "FatoraMasrofID", "ItemID", "GarmetraAmalID", "EnterNo", "EsalSarfWelvezoDriver"}
             If header.Table.Columns.Contains(field) AndAlso NumberOf(header, field) <> 0D Then _
-                Throw New VelratoWebRejection("WEB_LINKED_DOCUMENT", "document_id")
+                Throw New SilaWebRejection("WEB_LINKED_DOCUMENT", "document_id")
         Next
         ' Also blocked when another live receipt points back at this one.
         If header.Table.Columns.Contains("EsalSarfTypeWelvezoDriver") AndAlso
             CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblEsal WHERE EsalSarfWelvezoDriver=@d AND EsalSarfTypeWelvezoDriver=@s AND ISNULL(Del,0)<>1", "@d", t.DocumentID, "@s", t.SheetID) > 0 Then _
-            Throw New VelratoWebRejection("WEB_LINKED_DOCUMENT", "document_id")
+            Throw New SilaWebRejection("WEB_LINKED_DOCUMENT", "document_id")
         ' A journal marked with QaidDon nonzero is locked.
         If CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblQaidNo WITH(UPDLOCK,HOLDLOCK) WHERE QaidID=@q AND ISNULL(QaidDon,0)<>0", "@q", t.QaidID) > 0 Then _
-            Throw New VelratoWebRejection(BranchDocLockedCode, "document_id")
+            Throw New SilaWebRejection(BranchDocLockedCode, "document_id")
         DemandShiftOpen(c, tx, t.ShiftID)
     End Sub
 

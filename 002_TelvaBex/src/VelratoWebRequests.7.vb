@@ -53,7 +53,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' An empty key means the kind has no document permissions, so it is refused before any
         ' other check.
         If createKey = "" Then
-            Throw New VelratoWebRejection("WEB_PERMISSION_DENIED", "kind")
+            Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "kind")
         End If
         ' The create permission is demanded only for new documents. The kind's entry permission
         ' applies to edits as well.
@@ -76,21 +76,21 @@ Partial Public NotInheritable Class VelratoWebRequests
         End If
         ResolveHeaderRef(c, tx, request, body, capture, "account_ref")
         ResolveHeaderRef(c, tx, request, body, capture, "party_ref")
-        Dim reasons As New List(Of VelratoWebRejection)
+        Dim reasons As New List(Of SilaWebRejection)
         Dim marbleData As JObject = If(desktopRequestActive AndAlso offlineCreate AndAlso (kind = 5 OrElse kind = 17), ReadDesktopMarble(body, kind), Nothing)
         Dim sheetID As Integer = Id(body, "sheet_id", "sheet_id", edit IsNot Nothing)
         ' An edit must name its own sheet. Moving a document to another sheet is refused.
         If edit IsNot Nothing AndAlso sheetID <> edit.SheetID Then
-            Throw New VelratoWebRejection("WEB_SHEET_NOT_ALLOWED", "sheet_id")
+            Throw New SilaWebRejection("WEB_SHEET_NOT_ALLOWED", "sheet_id")
         End If
         Dim bookRow As DataRow = Sheet(c, tx, user, sheetID, kind)
         Dim bookSheetID As Integer = CInt(bookRow("SheetID"))
         Dim accountID As Integer = Id(body, "account_id", "account_id", False)
         If kindRule.AccountRule = "required" AndAlso accountID <= 0 Then
-            Throw New VelratoWebRejection("WEB_ACCOUNT_REQUIRED", "account_id")
+            Throw New SilaWebRejection("WEB_ACCOUNT_REQUIRED", "account_id")
         End If
         If kindRule.AccountRule = "none" AndAlso accountID > 0 Then
-            Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "account_id")
+            Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "account_id")
         End If
         Dim currencyID As Integer = Id(body, "currency_id", "currency_id", True)
         Dim docRate As Decimal = If(desktopRequestActive, DocumentRate(c, tx, user, body, currencyID, 0, 0D), Currency(c, tx, currencyID, False))
@@ -116,12 +116,12 @@ Partial Public NotInheritable Class VelratoWebRequests
             ' CustomerGroupID decides pricing.
             accountRow = VelratoStoreRepository.Table(c, tx, "SELECT ISNULL(t.TreeCurrID,0) TreeCurrID,cg.FatoraSarType,cg.FatoraAddSarNisba,cg.CustomerGroupID FROM dbo.TblTree t OUTER APPLY(SELECT TOP(1) g.FatoraSarType,g.FatoraAddSarNisba,g.CustomerGroupID FROM dbo.TblCustomerGroupTree gt JOIN dbo.TblCustomerGroup g ON gt.CustomerGroupID=g.CustomerGroupID WHERE gt.TreeID=t.TreeID ORDER BY gt.CustomerGroupID DESC) cg WHERE t.TreeID=@a", New Object() {"@a", accountID}).Rows.Cast(Of DataRow)().FirstOrDefault()
             If accountRow Is Nothing AndAlso Not desktopRequestActive Then
-                Throw New VelratoWebRejection("WEB_ACCOUNT_UNAVAILABLE", "account_id")
+                Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", "account_id")
             End If
             Dim accountCurrency As Integer = If(accountRow Is Nothing, 0, Convert.ToInt32(accountRow("TreeCurrID")))
             ' Currency mismatch is enforced only when the account has its own currency.
             If accountCurrency > 0 AndAlso accountCurrency <> currencyID AndAlso Not desktopRequestActive Then
-                Throw New VelratoWebRejection("WEB_CURRENCY_MISMATCH", "currency_id")
+                Throw New SilaWebRejection("WEB_CURRENCY_MISMATCH", "currency_id")
             End If
         End If
         ' Store precedence: the book's store, else the user's store, and for edits the document's
@@ -148,10 +148,10 @@ Partial Public NotInheritable Class VelratoWebRequests
             toStoreID = Id(body, "to_store_id", "to_store_id", True)
             RequireStore(c, tx, toStoreID, "to_store_id")
             If toStoreID = storeID Then
-                Throw New VelratoWebRejection("WEB_TRANSFER_SAME_STORE", "to_store_id")
+                Throw New SilaWebRejection("WEB_TRANSFER_SAME_STORE", "to_store_id")
             End If
         ElseIf body("to_store_id") IsNot Nothing Then
-            Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "to_store_id")
+            Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "to_store_id")
         End If
         Dim costCenterID As Integer = CInt(NumberOf(bookRow, "FatoraTreeCostID"))
         If costCenterID <= 0 Then
@@ -173,7 +173,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim seenItems As New HashSet(Of String)(StringComparer.Ordinal)
         Dim discount As Decimal = Amount(body, "discount", "discount", False)
         If discount > 0D AndAlso Not kindRule.AllowDiscount AndAlso Not desktopRequestActive Then
-            Throw New VelratoWebRejection("WEB_DISCOUNT_NOT_ALLOWED", "discount")
+            Throw New SilaWebRejection("WEB_DISCOUNT_NOT_ALLOWED", "discount")
         End If
         Dim draft As New VelratoInvoiceEntryDraft() With {
             .MainFormType = kind,
@@ -189,7 +189,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim lineArray As JArray = TryCast(body("lines"), JArray)
         ' A document needs 1 to MaxLinesOf(200) lines. An empty or missing array is refused.
         If lineArray Is Nothing OrElse lineArray.Count < 1 OrElse lineArray.Count > MaxLinesOf(ImportMaxDocumentRows) Then
-            Throw New VelratoWebRejection("WEB_LINES_REQUIRED", "lines")
+            Throw New SilaWebRejection("WEB_LINES_REQUIRED", "lines")
         End If
         ' Price and cost contexts are loaded only for users without change-price permission, whose
         ' prices are checked against them.
@@ -225,7 +225,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             Dim prefix As String = "lines[" & lineIndex.ToString(CultureInfo.InvariantCulture) & "]."
             Dim lineObject As JObject = TryCast(lineToken, JObject)
             If lineObject Is Nothing Then
-                Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "lines")
+                Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "lines")
             End If
             Allow(lineObject, prefix, If(capture IsNot Nothing, lineFields.Concat(LineRefFields), lineFields))
             If capture IsNot Nothing Then
@@ -235,12 +235,12 @@ Partial Public NotInheritable Class VelratoWebRequests
             ' with the request lines.
             Dim nativeLineID As Long = If(nativeLines, NativeLineIdOf(lineObject, prefix), 0L)
             If nativeLineID > 0L AndAlso Not seenNative.Add(nativeLineID) Then
-                Throw New VelratoWebRejection("WEB_DUPLICATE_LINE", prefix & "native_line_id")
+                Throw New SilaWebRejection("WEB_DUPLICATE_LINE", prefix & "native_line_id")
             End If
             nativeLineIDs.Add(nativeLineID)
             Dim lineID As String = Text(lineObject, "line_id", 40, prefix & "line_id")
             If lineID = "" OrElse Not seenLineIDs.Add(lineID) Then
-                Throw New VelratoWebRejection("WEB_DUPLICATE_LINE", prefix & "line_id")
+                Throw New SilaWebRejection("WEB_DUPLICATE_LINE", prefix & "line_id")
             End If
             Dim itemID As Integer = Id(lineObject, "item_id", prefix & "item_id", True)
             Dim unitID As Integer = Id(lineObject, "unit_id", prefix & "unit_id", True)
@@ -251,18 +251,18 @@ Partial Public NotInheritable Class VelratoWebRequests
                 nativeLineIDs.RemoveAt(nativeLineIDs.Count - 1)
             Else
                 If lineQuantity <= 0D Then
-                    Throw New VelratoWebRejection("WEB_QUANTITY_REQUIRED", prefix & "quantity")
+                    Throw New SilaWebRejection("WEB_QUANTITY_REQUIRED", prefix & "quantity")
                 End If
                 ' The query must return exactly one row. Deleted items and units with a
                 ' non-positive factor never match.
                 Dim itemTable As DataTable = VelratoStoreRepository.Table(c, tx, "SELECT i.ItemName,ISNULL(i.ItemCost,0) ItemCost,ISNULL(i.ItemType,N'') ItemType,ISNULL(i.ItemHasSerialNumber,0) HasSerial,ISNULL(i.ItemHasSlahia,0) HasExpiry,ISNULL(i.ItemStopPay,0) StopPay,ISNULL(i.ItemStopHaraka,0) StopMovement,u.UnitKmia,ISNULL(u.UnitSar,0) UnitSar,ISNULL(i.ItemSarJ,0) ItemSarJ,ISNULL(i.ItemSarJJ,0) ItemSarJJ,i.ItemCurrID,(SELECT TOP(1) cr.CurrSarf FROM dbo.TblCurrency cr WHERE cr.CurrID=i.ItemCurrID) ItemCurrRate FROM dbo.TblItem i JOIN dbo.TblUnity u ON u.ItemID=i.ItemID WHERE i.ItemID=@i AND u.UnitID=@u AND ISNULL(i.Del,0)=0 AND u.UnitKmia>0", New Object() {"@i", itemID, "@u", unitID})
                 If itemTable.Rows.Count <> 1 Then
-                    Throw New VelratoWebRejection("WEB_ITEM_OR_UNIT_UNAVAILABLE", prefix & "item_id")
+                    Throw New SilaWebRejection("WEB_ITEM_OR_UNIT_UNAVAILABLE", prefix & "item_id")
                 End If
                 Dim itemRow As DataRow = itemTable.Rows(0)
                 ' DesktopWaits lets a desktop request defer this check instead of failing here.
                 If Convert.ToInt64(itemRow("StopMovement")) = 1L AndAlso Not DesktopWaits("WEB_ITEM_MOVEMENT_STOPPED", prefix & "item_id") Then
-                    Throw New VelratoWebRejection("WEB_ITEM_MOVEMENT_STOPPED", prefix & "item_id")
+                    Throw New SilaWebRejection("WEB_ITEM_MOVEMENT_STOPPED", prefix & "item_id")
                 End If
                 Dim lineExpiry As Date? = Nothing
                 Dim lineSerials As List(Of String) = Nothing
@@ -271,16 +271,16 @@ Partial Public NotInheritable Class VelratoWebRequests
                 If desktopLines Then
                     DesktopStockLine(c, tx, kind, storeID, lineObject, prefix, itemID, itemRow, lineQuantity, stockLines, lineExpiry, lineSerials)
                 ElseIf Convert.ToInt64(itemRow("HasSerial")) <> 0L OrElse Convert.ToInt64(itemRow("HasExpiry")) <> 0L Then
-                    Throw New VelratoWebRejection("WEB_SERIAL_OR_EXPIRY_REQUIRED", prefix & "item_id")
+                    Throw New SilaWebRejection("WEB_SERIAL_OR_EXPIRY_REQUIRED", prefix & "item_id")
                 End If
                 If kindRule.StopPay AndAlso Convert.ToInt64(itemRow("StopPay")) <> 0L AndAlso Not DesktopWaits("WEB_ITEM_SALE_STOPPED", prefix & "item_id") Then
-                    Throw New VelratoWebRejection("WEB_ITEM_SALE_STOPPED", prefix & "item_id")
+                    Throw New SilaWebRejection("WEB_ITEM_SALE_STOPPED", prefix & "item_id")
                 End If
                 If bookItemScope Then
                     ' If the scope view does not exist, every item counts as outside the book.
                     If Not scopeViewExists OrElse CountOf(c, tx, "SELECT COUNT(*) FROM dbo.ViewItemEffectiveSheetScope cs WHERE cs.SheetID=@s AND cs.ItemID=@i", New Object() {"@s", bookSheetID, "@i", itemID}) = 0 Then
                         If Not DesktopWaits("WEB_ITEM_OUTSIDE_BOOK", prefix & "item_id") Then
-                            Throw New VelratoWebRejection("WEB_ITEM_OUTSIDE_BOOK", prefix & "item_id")
+                            Throw New SilaWebRejection("WEB_ITEM_OUTSIDE_BOOK", prefix & "item_id")
                         End If
                     End If
                 End If
@@ -288,7 +288,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 ' added when an expiry is set. For example, item 12 unit 3 gives "12:3".
                 If Not allowRepeat AndAlso Convert.ToString(itemRow("ItemType")) <> "1" Then
                     If Not seenItems.Add(itemID.ToString(CultureInfo.InvariantCulture) & ":" & unitID.ToString(CultureInfo.InvariantCulture) & If(lineExpiry.HasValue, ":" & lineExpiry.Value.ToString("yyyy-MM-dd", CultureInfo.InvariantCulture), "")) AndAlso Not DesktopWaits("WEB_ITEM_REPEATED", prefix & "item_id") Then
-                        Throw New VelratoWebRejection("WEB_ITEM_REPEATED", prefix & "item_id")
+                        Throw New SilaWebRejection("WEB_ITEM_REPEATED", prefix & "item_id")
                     End If
                 End If
                 Dim unitFactor As Decimal = Convert.ToDecimal(itemRow("UnitKmia"))
@@ -301,16 +301,16 @@ Partial Public NotInheritable Class VelratoWebRequests
                     unitPrice = Decimal.Round(itemCost / docRate * unitFactor, 3)
                 ElseIf lineObject("price") Is Nothing AndAlso Not user.Can("sales.showprice.access") AndAlso Not PriceIsFree(user, itemRow) Then
                     If Not priceRule.Supported Then
-                        Throw New VelratoWebRejection("WEB_PRICE_TYPE_UNSUPPORTED", prefix & "price")
+                        Throw New SilaWebRejection("WEB_PRICE_TYPE_UNSUPPORTED", prefix & "price")
                     End If
                     Dim expectedPrice As Decimal? = ExpectedUnitPrice(c, tx, kind, priceRule, itemRow, itemID, unitID, unitFactor, currencyID, docRate, rounding)
                     If Not expectedPrice.HasValue AndAlso ScreenPricedLine(kind, priceRule, itemRow, currencyID, docRate) Then
-                        Throw New VelratoWebRejection("WEB_PRICE_TYPE_UNSUPPORTED", prefix & "price")
+                        Throw New SilaWebRejection("WEB_PRICE_TYPE_UNSUPPORTED", prefix & "price")
                     End If
                     ' Missing expected prices are always rejected. A zero or negative one is
                     ' rejected unless in desktop mode.
                     If Not expectedPrice.HasValue OrElse (expectedPrice.Value <= 0D AndAlso Not desktopRequestActive) Then
-                        Throw New VelratoWebRejection("WEB_PRICE_REQUIRED", prefix & "price")
+                        Throw New SilaWebRejection("WEB_PRICE_REQUIRED", prefix & "price")
                     End If
                     unitPrice = expectedPrice.Value
                 Else
@@ -323,15 +323,15 @@ Partial Public NotInheritable Class VelratoWebRequests
                     ' item. A new line at zero still needs desktop mode.
                     Dim keptZero As Boolean = unitPrice = 0D AndAlso KeptZeroPriceLine(c, tx, nativeLineID, itemID)
                     If unitPrice <= 0D AndAlso Not keptZero AndAlso Not desktopRequestActive Then
-                        Throw New VelratoWebRejection("WEB_PRICE_REQUIRED", prefix & "price")
+                        Throw New SilaWebRejection("WEB_PRICE_REQUIRED", prefix & "price")
                     End If
                     If Not keptZero AndAlso Not PriceIsFree(user, itemRow) Then
                         If Not priceRule.Supported Then
-                            Throw New VelratoWebRejection("WEB_PRICE_TYPE_UNSUPPORTED", prefix & "price")
+                            Throw New SilaWebRejection("WEB_PRICE_TYPE_UNSUPPORTED", prefix & "price")
                         End If
                         Dim allowedPrice As Decimal? = ExpectedUnitPrice(c, tx, kind, priceRule, itemRow, itemID, unitID, unitFactor, currencyID, docRate, rounding)
                         If Not allowedPrice.HasValue Then
-                            Throw New VelratoWebRejection("WEB_PRICE_TYPE_UNSUPPORTED", prefix & "price")
+                            Throw New SilaWebRejection("WEB_PRICE_TYPE_UNSUPPORTED", prefix & "price")
                         End If
                         ' On a price mismatch, desktop offline rows record a reason and keep the
                         ' line, while every other request is rejected. A zero allowed price
@@ -339,9 +339,9 @@ Partial Public NotInheritable Class VelratoWebRequests
                         If unitPrice <> allowedPrice.Value Then
                             If allowedPrice.Value <> 0D OrElse Not user.Can("sales.showprice.access") Then
                                 If capture Is Nothing OrElse Not IsDesktopRow(request) Then
-                                    Throw New VelratoWebRejection("WEB_PRICE_NOT_ALLOWED", prefix & "price")
+                                    Throw New SilaWebRejection("WEB_PRICE_NOT_ALLOWED", prefix & "price")
                                 End If
-                                reasons.Add(New VelratoWebRejection("WEB_PRICE_NOT_ALLOWED", prefix & "price"))
+                                reasons.Add(New SilaWebRejection("WEB_PRICE_NOT_ALLOWED", prefix & "price"))
                             End If
                         End If
                     End If
@@ -367,7 +367,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Next
         ' If every line was dropped as negative, the document is refused as a whole.
         If draft.Items.Count = 0 AndAlso lineArray.Count > 0 Then
-            Throw New VelratoWebRejection(DesktopNegativeLineCode, "lines")
+            Throw New SilaWebRejection(DesktopNegativeLineCode, "lines")
         End If
         RequireWebSafeLines(c, tx, user, bookRow, draft, Id(body, "document_id", "document_id", False), bookSheetID)
         AddWebGiftLines(c, tx, user, kind, bookRow, draft, nativeLineIDs, storeID, edit Is Nothing, nativeLines)
@@ -376,10 +376,10 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' A discount above the line total is always refused. Otherwise the percent limit applies
         ' unless the user's limit is 100. For example, 15 off 100 is 15%, over a 10% limit.
         If draft.Discount > linesTotal AndAlso Not DesktopWaits("WEB_DISCOUNT_EXCEEDS_LIMIT", "discount") Then
-            Throw New VelratoWebRejection("WEB_DISCOUNT_EXCEEDS_LIMIT", "discount")
+            Throw New SilaWebRejection("WEB_DISCOUNT_EXCEEDS_LIMIT", "discount")
         End If
         If kindRule.DiscountLimit AndAlso draft.Discount > 0D AndAlso draft.Discount <= linesTotal AndAlso user.MaxDiscountPercent <> 100D AndAlso linesTotal > 0D AndAlso draft.Discount / linesTotal * 100D > user.MaxDiscountPercent AndAlso Not DesktopWaits("WEB_DISCOUNT_EXCEEDS_LIMIT", "discount") Then
-            Throw New VelratoWebRejection("WEB_DISCOUNT_EXCEEDS_LIMIT", "discount")
+            Throw New SilaWebRejection("WEB_DISCOUNT_EXCEEDS_LIMIT", "discount")
         End If
         If kindRule.CheckStock Then
             ' The reasons list is passed only for offline captures.
@@ -410,7 +410,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             If postRequested Then
                 Demand(user, approveKey, postField)
                 If Not CanPostFromWeb(c, tx, kind, bookSheetID) Then
-                    Throw New VelratoWebRejection("WEB_APPROVE_IN_DESKTOP", postField)
+                    Throw New SilaWebRejection("WEB_APPROVE_IN_DESKTOP", postField)
                 End If
                 post = reasons.Count = 0
             Else
@@ -444,7 +444,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             For Each column As KeyValuePair(Of String, Object) In branchPatch.Columns
                 header.Columns(column.Key) = column.Value
             Next
-            Dim laneReasons As New List(Of VelratoWebRejection)
+            Dim laneReasons As New List(Of SilaWebRejection)
             TakeDesktopLaneReasons(laneReasons)
             If laneReasons.Count > 0 Then
                 reasons.AddRange(laneReasons)
@@ -477,10 +477,10 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' Differing totals and refused posting become reasons. Either one leaves the outcome
         ' reported as not posted.
         If saved.TotalsDiffer IsNot Nothing Then
-            reasons.Add(New VelratoWebRejection(DesktopTotalsDifferCode, "asserted_totals"))
+            reasons.Add(New SilaWebRejection(DesktopTotalsDifferCode, "asserted_totals"))
         End If
         If saved.PostingRefused IsNot Nothing Then
-            reasons.Add(New VelratoWebRejection(DesktopPostingRefusedCode, saved.PostingRefused))
+            reasons.Add(New SilaWebRejection(DesktopPostingRefusedCode, saved.PostingRefused))
             post = False
         End If
         ' Kinds 13 and 18 update car state after saving.

@@ -19,7 +19,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim capture As OfflineCapture = Nothing
         If desktop Then
             capture = OfflineOf(body)
-            If capture Is Nothing Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "offline")
+            If capture Is Nothing Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "offline")
             StampOffline(c, tx, request, capture)
             ' The duplicate check runs before any reads or posting. A resent offline request then
             ' returns its earlier outcome instead of posting a second journal.
@@ -33,11 +33,11 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim account = Convert.ToInt32(
             VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(" & If(card, "CardKhazenaID", "KhazenaID") & ",0) " &
                                        "FROM dbo.TblUser WHERE UserNo=@u", "@u", user.UserNo), InvariantCulture)
-        If account <= 0 Then Throw New VelratoWebRejection("WEB_SETTLEMENT_CASHBOX_REQUIRED", "kind")
+        If account <= 0 Then Throw New SilaWebRejection("WEB_SETTLEMENT_CASHBOX_REQUIRED", "kind")
         Dim ds = VelratoStoreRepository.Table(c, tx,
             "SELECT TOP(1) ISNULL(TreeID_EradKhazena,0) EradKhazena,ISNULL(TreeID_EradCard,0) EradCard," &
             "ISNULL(TreeID_AjezFaied,0) AjezFaied,ISNULL(TreeID_CardMasrof,0) CardMasrof FROM dbo.TblTreeStatic ORDER BY IDNumber")
-        If ds.Rows.Count = 0 Then Throw New VelratoWebRejection("WEB_SETTLEMENT_SETUP", "kind")
+        If ds.Rows.Count = 0 Then Throw New SilaWebRejection("WEB_SETTLEMENT_SETUP", "kind")
         Dim treeStatic = ds.Rows(0)
         Dim settlementAccount = Convert.ToInt32(treeStatic(If(card, "EradCard", "EradKhazena")), InvariantCulture)
         Dim offsetAccount = Convert.ToInt32(treeStatic("AjezFaied"), InvariantCulture)
@@ -47,15 +47,15 @@ Partial Public NotInheritable Class VelratoWebRequests
         If settlementAccount <= 0 OrElse offsetAccount <= 0 OrElse
             Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx,
                 "SELECT COUNT(*) FROM dbo.TblTree WHERE TreeID=@e", "@e", settlementAccount), InvariantCulture) <> 1 Then _
-            Throw New VelratoWebRejection("WEB_SETTLEMENT_SETUP", "kind")
+            Throw New SilaWebRejection("WEB_SETTLEMENT_SETUP", "kind")
         Dim at = VelratoStoreRepository.Table(c, tx,
             "SELECT ISNULL(TreeName,N'') TreeName,ISNULL(TreeMelsavel,0) TreeMelsavel FROM dbo.TblTree " &
             "WHERE TreeID=@t AND ISNULL(Del,0)=0", "@t", account)
-        If at.Rows.Count <> 1 Then Throw New VelratoWebRejection("WEB_ACCOUNT_UNAVAILABLE", "kind")
+        If at.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", "kind")
         Dim accountName = Convert.ToString(at.Rows(0)("TreeName"), InvariantCulture)
         Dim originalBalance = Convert.ToDecimal(at.Rows(0)("TreeMelsavel"), InvariantCulture)
         Dim delivered = Amount(body, "delivered", "delivered", True)
-        If delivered <= 0D Then Throw New VelratoWebRejection("WEB_AMOUNT_REQUIRED", "delivered")
+        If delivered <= 0D Then Throw New SilaWebRejection("WEB_AMOUNT_REQUIRED", "delivered")
         Dim remaining = Amount(body, "remaining", "remaining", False)
         Dim feeAmount As Decimal = 0D
         If card AndAlso costAccount > 0 Then
@@ -77,7 +77,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' A sheet without its own cost center falls back to the user's.
         Dim costCenter = Convert.ToInt32(NumberOf(sh, "QaidTreeCostID"))
         If costCenter <= 0 Then costCenter = user.TreeCostID
-        Dim draft = New VelratoJournalEntryDraft() With {
+        Dim draft = New SilaJournalEntryDraft() With {
             .SheetId = CInt(sh("SheetID")),
             .SheetName = CStr(sh("SheetName")),
             .SheetTblNoName = Convert.ToString(sh("TblNoName")),
@@ -122,10 +122,10 @@ Partial Public NotInheritable Class VelratoWebRequests
     End Function
 
     Private Shared Function SettlementLine(
-        side As String, account As Integer, value As Decimal, note As String) As VelratoJournalEntryLineDraft
+        side As String, account As Integer, value As Decimal, note As String) As SilaJournalEntryLineDraft
         ' Every line amount is rounded again here to 3 places with the default midpoint-to-even
         ' rule.
-        Return New VelratoJournalEntryLineDraft() With {
+        Return New SilaJournalEntryLineDraft() With {
             .Side = side, .AccountId = account, .Amount = Decimal.Round(value, 3), .Note = note}
     End Function
 
@@ -162,12 +162,12 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' is allowed or the sheet has no primary parent. The account must be an undeleted, visible
         ' leaf.
         If CountOf(c, tx, sql, "@a", account, "@p1", If(canOverrideBookGroup, 0L, primary), "@p2", backup) <> 1 Then _
-            Throw New VelratoWebRejection("WEB_ACCOUNT_UNAVAILABLE", "account_id")
+            Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", "account_id")
     End Sub
 
     Private Shared Sub RequireRestaurantReceiptLimit(
         c As SqlConnection, tx As SqlTransaction, user As WebUser, kind As Integer, account As Integer, amount As Decimal,
-        Optional review As List(Of VelratoWebRejection) = Nothing)
+        Optional review As List(Of SilaWebRejection) = Nothing)
         If NumberOf(ProgRow(c, tx, user), "SystemEdit_Resturant") <> 1D OrElse user.Can("inventory.skipmaxbalance.access") Then Return
         Dim parent = VelratoStoreRepository.Table(c, tx,
             "WITH edges AS (" & CardParentRows(c, tx, False) & ") SELECT ISNULL(e.ParentID,0) TreeParentID,ISNULL(t.TreeMelsavel,0) TreeMelsavel," &
@@ -185,8 +185,8 @@ Partial Public NotInheritable Class VelratoWebRequests
         If (kind = 8 AndAlso finalBalance < 0D) OrElse (kind = 9 AndAlso finalBalance > 0D) Then
             ' With a review list the breach is collected instead of thrown, so the caller can
             ' report every issue at once.
-            If review Is Nothing Then Throw New VelratoWebRejection("WEB_RECEIPT_OVER_BALANCE", "amount")
-            review.Add(New VelratoWebRejection("WEB_RECEIPT_OVER_BALANCE", "amount"))
+            If review Is Nothing Then Throw New SilaWebRejection("WEB_RECEIPT_OVER_BALANCE", "amount")
+            review.Add(New SilaWebRejection("WEB_RECEIPT_OVER_BALANCE", "amount"))
         End If
     End Sub
 
@@ -209,15 +209,15 @@ Partial Public NotInheritable Class VelratoWebRequests
                                 "LTRIM(RTRIM(ISNULL(CONVERT(nvarchar(200),CarIDNo),N'')))<>N''",
                         "@i", itemId) > 0 AndAlso
                 (draft.Items(i).UnitKmia <> 1D OrElse draft.Items(i).FatoraKmia <> 1D) Then _
-                Throw New VelratoWebRejection("WEB_CAR_QUANTITY_ONE", path & "].quantity")
+                Throw New SilaWebRejection("WEB_CAR_QUANTITY_ONE", path & "].quantity")
             Dim barcodeId = draft.Items(i).BarcodeId
             ' Lines accepted by DesktopSlabOwned skip the barcode checks and keep their values as
             ' sent.
             If barcodeId <> 0L AndAlso Not DesktopSlabOwned(c, tx, draft, i, selfDocumentId, selfSheetId) Then
                 Dim field = path & "].barcode_id"
-                If Not externalNames Then Throw New VelratoWebRejection("WEB_FIELD_NOT_AVAILABLE", field)
+                If Not externalNames Then Throw New SilaWebRejection("WEB_FIELD_NOT_AVAILABLE", field)
                 ' The same barcode may appear on only one line of a draft.
-                If Not seenBarcodes.Add(barcodeId) Then Throw New VelratoWebRejection("WEB_DUPLICATE_LINE", field)
+                If Not seenBarcodes.Add(barcodeId) Then Throw New SilaWebRejection("WEB_DUPLICATE_LINE", field)
                 ' UPDLOCK and HOLDLOCK keep the barcode row locked until the transaction ends. A
                 ' concurrent invoice then cannot pass the sold check for the same barcode before
                 ' this one saves.
@@ -228,14 +228,14 @@ Partial Public NotInheritable Class VelratoWebRequests
                     "ISNULL(TRY_CONVERT(decimal(18,3),b.Alertefa),0) Alertefa,ISNULL(b.BarcodeSale,0) BarcodeSale " &
                     "FROM dbo.TblBarcode b WITH(UPDLOCK,HOLDLOCK) WHERE b.BarcodeID=@b", "@b", barcodeId)
                 If found.Rows.Count <> 1 OrElse Convert.ToInt64(NumberOf(found.Rows(0), "ItemID")) <> itemId Then _
-                    Throw New VelratoWebRejection("WEB_BARCODE_NOT_ITEM", field)
+                    Throw New SilaWebRejection("WEB_BARCODE_NOT_ITEM", field)
                 Dim barcodeRow = found.Rows(0)
                 If Convert.ToInt64(barcodeRow("BarcodeSale")) = 1L AndAlso
                     CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblFatoraHaraka h JOIN dbo.TblFatora f " &
                                    "ON f.FatoraID=h.FatoraID AND f.DocumentType=h.DocumentType " &
                                    "WHERE h.CysarexBarcodeID=@b AND ISNULL(f.Del,0)=0 AND NOT(h.FatoraID=@d AND h.DocumentType=@s)",
                             "@b", barcodeId, "@d", selfDocumentId, "@s", selfSheetId) > 0 Then _
-                    Throw New VelratoWebRejection("WEB_BARCODE_SOLD", field)
+                    Throw New SilaWebRejection("WEB_BARCODE_SOLD", field)
                 Dim length = Convert.ToDecimal(barcodeRow("Altol"), InvariantCulture)
                 Dim width = Convert.ToDecimal(barcodeRow("Alard"), InvariantCulture)
                 Dim height = Convert.ToDecimal(barcodeRow("Alertefa"), InvariantCulture)
@@ -246,7 +246,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 Dim expected = If(length = 0D, 1D, length) * If(width = 0D, 1D, width) *
                     If(height = 0D, 1D, height) * If(pieces = 0D, 1D, pieces)
                 If draft.Items(i).FatoraKmia <> expected Then _
-                    Throw New VelratoWebRejection("WEB_DIMENSION_QUANTITY", path & "].quantity")
+                    Throw New SilaWebRejection("WEB_DIMENSION_QUANTITY", path & "].quantity")
                 draft.Items(i).DimLength = length
                 draft.Items(i).DimWidth = width
                 draft.Items(i).DimHeight = height
@@ -268,7 +268,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             "SELECT COUNT(*) FROM dbo.TblBarcode t JOIN dbo.TblBarcode s " &
             "ON s.ItemID=t.ItemID AND s.SubPackCode=t.SubPackCode WHERE t.BarcodeID IN (" & ids & ") " &
             "AND t.SubPackCode IS NOT NULL AND ISNULL(s.BarcodeSale,0)=0 AND s.BarcodeID NOT IN (" & ids & ")") > 0 Then _
-            Throw New VelratoWebRejection("WEB_SUBPACK_INCOMPLETE", "lines")
+            Throw New SilaWebRejection("WEB_SUBPACK_INCOMPLETE", "lines")
     End Sub
 
     Private Shared Function SendAccountMessage(
@@ -278,10 +278,10 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim requestId = CType(row("RequestID"), Guid), kind = CStr(row("Kind"))
         Dim channel = Text(body, "channel", 10, "channel")
         If channel <> "sms" AndAlso channel <> "whatsapp" Then _
-            Throw New VelratoWebRejection("WEB_MESSAGE_CHANNEL_INVALID", "channel")
+            Throw New SilaWebRejection("WEB_MESSAGE_CHANNEL_INVALID", "channel")
         ' Statements go only by WhatsApp; claims may use SMS or WhatsApp.
         If Not isClaim AndAlso channel <> "whatsapp" Then _
-            Throw New VelratoWebRejection("WEB_MESSAGE_CHANNEL_INVALID", "channel")
+            Throw New SilaWebRejection("WEB_MESSAGE_CHANNEL_INVALID", "channel")
         RequireChannel(c, tx, user, channel, connectionString)
         Dim account = LoadMessageAccount(c, tx, user, Id(body, "account_id", "account_id", True), isClaim)
         Dim fromDate, toDate As DateTime
@@ -289,28 +289,28 @@ Partial Public NotInheritable Class VelratoWebRequests
         If isClaim Then
             toDate = DateOf(body, "as_of", "as_of", False)
             If toDate = Nothing Then toDate = DateTime.Today
-            If toDate > DateTime.Today Then Throw New VelratoWebRejection("WEB_DATE_INVALID", "as_of")
+            If toDate > DateTime.Today Then Throw New SilaWebRejection("WEB_DATE_INVALID", "as_of")
             ' The attachment flag is read only when present and non-null. Without it, sending
             ' statement_from is rejected as an envelope error.
             If body("attach_statement") IsNot Nothing AndAlso body("attach_statement").Type <> JTokenType.Null Then _
                 statement = Bool(body, "attach_statement", "attach_statement")
             If statement Then
                 If channel <> "whatsapp" Then _
-                    Throw New VelratoWebRejection("WEB_MESSAGE_ATTACH_WHATSAPP_ONLY", "attach_statement")
+                    Throw New SilaWebRejection("WEB_MESSAGE_ATTACH_WHATSAPP_ONLY", "attach_statement")
                 Demand(user, "accounting.accountmovement.access", "attach_statement")
                 fromDate = DateOf(body, "statement_from", "statement_from", True)
                 ' Statement ranges may span at most 366 days and must end no later than the claim
                 ' date.
                 If fromDate > toDate OrElse (toDate - fromDate).TotalDays > 366 Then _
-                    Throw New VelratoWebRejection("WEB_DATE_INVALID", "statement_from")
+                    Throw New SilaWebRejection("WEB_DATE_INVALID", "statement_from")
             ElseIf DateOf(body, "statement_from", "statement_from", False) <> Nothing Then
-                Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "statement_from")
+                Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "statement_from")
             End If
         Else
             fromDate = DateOf(body, "from", "from", True)
             toDate = DateOf(body, "to", "to", True)
             If toDate < fromDate OrElse (toDate - fromDate).TotalDays > 366 Then _
-                Throw New VelratoWebRejection("WEB_DATE_INVALID", "to")
+                Throw New SilaWebRejection("WEB_DATE_INVALID", "to")
             statement = True
         End If
         Dim capture = ReadFinancialMessage(connectionString, requestId, user, account, channel, kind)
@@ -319,13 +319,13 @@ Partial Public NotInheritable Class VelratoWebRequests
         If ledger.Rows.Count = 1 Then
             Dim resumed = ResumeMessage(c, tx, connectionString, ledger.Rows(0), account, isClaim)
             If resumed IsNot Nothing Then Return resumed
-            If capture Is Nothing Then Throw New VelratoWebRejection("WEB_REPORT_SOURCE_UNAVAILABLE", "")
+            If capture Is Nothing Then Throw New SilaWebRejection("WEB_REPORT_SOURCE_UNAVAILABLE", "")
             Dim recipient = CStr(ledger.Rows(0)("Recipient")),
                 ledgerMessage = CStr(ledger.Rows(0)("MessageText"))
             ' A repeated RequestID must carry the same recipient and text as the first attempt, so
             ' one request id never sends two different messages.
             If recipient <> capture.Recipient OrElse ledgerMessage <> capture.Message Then _
-                Throw New VelratoWebRejection("WEB_REQUEST_CONFLICT", "")
+                Throw New SilaWebRejection("WEB_REQUEST_CONFLICT", "")
         Else
             ' The quota is charged only on the first attempt. Retries go through the ledger branch
             ' above.
@@ -347,7 +347,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                     currency = nativeStatement.CurrencyName
                 End If
                 ' A claim needs a positive amount; zero or credit balances are rejected.
-                If isClaim AndAlso amount <= 0D Then Throw New VelratoWebRejection("WEB_MESSAGE_NO_DEBT", "account_id")
+                If isClaim AndAlso amount <= 0D Then Throw New SilaWebRejection("WEB_MESSAGE_NO_DEBT", "account_id")
                 capture = New FinancialMessageCapture() With {
                     .Authority = authority, .Recipient = MessageRecipient(account, channel),
                     .FileName = If(statement, SafeAttachmentName("كشف حساب " & account.TreeNum), ""),
@@ -358,7 +358,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 If statement Then capture.Pdf = VelratoWebPrints.RenderCapturedStatementForMessage(
                     connectionString, user.UserNo, user.Dims.SessionID, nativeStatement)
                 If statement AndAlso (capture.Pdf Is Nothing OrElse capture.Pdf.Length = 0) Then _
-                    Throw New VelratoWebRejection("WEB_PRINT_FAILED", "")
+                    Throw New SilaWebRejection("WEB_PRINT_FAILED", "")
                 ' The capture is saved before the message is marked, so a retry after this point
                 ' finds it.
                 SaveFinancialMessage(connectionString, requestId, user, account, channel, kind, capture, amount)
@@ -368,7 +368,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         End If
         ' The authority is checked on every path, including resumed ones, before anything is sent.
         If Not VelratoAiArtifactAuthority.IsCurrent(capture.Authority) Then
-            Throw New VelratoWebRejection("WEB_PERMISSION_DENIED", "")
+            Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
         End If
         If channel = "sms" Then
             Dim sms As New VelratoSmsDebtRow() With {
@@ -381,7 +381,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 Dim providerReason = If(sent Is Nothing OrElse sent.LogRows Is Nothing OrElse
                     sent.LogRows.Count <= 0, "", If(sent.LogRows(0).Note, ""))
                 FinishMessage(connectionString, requestId, "failed", 0, "WEB_SMS_PROVIDER_FAILED", providerReason)
-                Throw New VelratoWebRejection("WEB_SMS_PROVIDER_FAILED", "channel")
+                Throw New SilaWebRejection("WEB_SMS_PROVIDER_FAILED", "channel")
             End If
             FinishMessage(connectionString, requestId, "sent", 0, "", "")
             Return MessageOutcome(account, channel, isClaim, "sent", capture.Recipient)
@@ -393,7 +393,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                                     "VelratoWeb.Financial", "account:" & account.TreeID.ToString(InvariantCulture),
                                     attachment)
         Catch ex As Exception When TypeOf ex IsNot SqlException
-            Dim rejection = TryCast(ex, VelratoWebRejection)
+            Dim rejection = TryCast(ex, SilaWebRejection)
             FinishMessage(connectionString, requestId, "failed", 0,
                           If(rejection IsNot Nothing, rejection.Code, "WEB_MESSAGE_FAILED"), "")
             Throw

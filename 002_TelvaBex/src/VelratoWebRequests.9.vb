@@ -37,7 +37,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                                             ByVal user As WebUser,
                                             ByVal body As Newtonsoft.Json.Linq.JObject,
                                             ByVal header As DocDims,
-                                            ByVal draft As VelratoJournalEntryDraft,
+                                            ByVal draft As SilaJournalEntryDraft,
                                             ByVal knownPairs As HashSet(Of String)) As List(Of DocDims)
         Dim out As New List(Of DocDims)
         ' body("lines") must be an array here, and draft.Lines must hold the same lines in the
@@ -67,7 +67,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' in one call.
         Dim budgetAlerts As New List(Of VelratoProjectBudgetAlert)
         For i = 0 To out.Count - 1
-            Dim ln As VelratoJournalEntryLineDraft = draft.Lines(i)
+            Dim ln As SilaJournalEntryLineDraft = draft.Lines(i)
             ' Any side other than "debit", in any letter case, is treated as credit.
             Dim isDebit = String.Equals(ln.Side, "debit", StringComparison.OrdinalIgnoreCase)
             budgetAlerts.Add(BudgetAlert(user, out(i), "lines[" & i.ToString(CultureInfo.InvariantCulture) & "].project_item_id", If(isDebit, ln.AccountId, 0), If(isDebit, 0, ln.AccountId), VelratoJournalEntryService.WebJournalLineLocal(ln, draft.CurrSarf), 0D))
@@ -121,21 +121,21 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' A document without a branch counts as belonging to the main branch.
         If b <= 0 Then b = d.MainBranchID
         If b <> d.CurrentBranchID AndAlso CountOf(c, tx, "SELECT COUNT(*) FROM velrato_web.v1_core_allowed_branches(@s) WHERE BranchID=@b", "@s", d.SessionID, "@b", b) = 0 Then _
-            Throw New VelratoWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
+            Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
     End Sub
 
     Private Shared Sub RequireStoreInBranch(ByVal c As SqlClient.SqlConnection, ByVal tx As SqlClient.SqlTransaction,
                                             ByVal user As WebUser, ByVal store As Integer, ByVal field As String)
         If user.Dims.CurrentBranchID > 0 AndAlso store > 0 AndAlso
            CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblStore WHERE StoreID=@s AND ISNULL(BranchID,0) IN(0,@b)", "@s", store, "@b", user.Dims.CurrentBranchID) = 0 Then _
-            Throw New VelratoWebRejection("WEB_STORE_NOT_ALLOWED", field)
+            Throw New SilaWebRejection("WEB_STORE_NOT_ALLOWED", field)
     End Sub
 
     ' The rate arrives as a decimal string: positive, at most four decimals and no more than 99999999.
     Private Shared Function RateValue(ByVal j As Newtonsoft.Json.Linq.JObject, ByVal name As String, ByVal field As String) As Decimal
         Dim t = j(name)
         If t Is Nothing OrElse t.Type = Newtonsoft.Json.Linq.JTokenType.Null Then _
-            Throw New VelratoWebRejection("WEB_AMOUNT_REQUIRED", field)
+            Throw New SilaWebRejection("WEB_AMOUNT_REQUIRED", field)
         Dim v As Decimal
         ' Only a JSON string is accepted; a JSON number is rejected. AllowDecimalPoint admits no
         ' sign, thousands separator, exponent or surrounding space. "1.2340" passes because
@@ -143,7 +143,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         If t.Type <> Newtonsoft.Json.Linq.JTokenType.String OrElse
            Not Decimal.TryParse(CStr(t), NumberStyles.AllowDecimalPoint, CultureInfo.InvariantCulture, v) OrElse
            v <= 0D OrElse v > 99999999D OrElse v <> Decimal.Round(v, 4) Then _
-            Throw New VelratoWebRejection("WEB_AMOUNT_INVALID", field)
+            Throw New SilaWebRejection("WEB_AMOUNT_INVALID", field)
         Return v
     End Function
 
@@ -167,7 +167,7 @@ Partial Public NotInheritable Class VelratoWebRequests
 
         Dim key = VelratoPermissionCatalog.ReceiptPermissionKey(kind, "create")
         ' A kind with no receipt permission key is refused outright.
-        If key = "" Then Throw New VelratoWebRejection("WEB_PERMISSION_DENIED", "kind")
+        If key = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "kind")
         Demand(user, key, "kind")
 
         Dim offline As OfflineCapture = If(request IsNot Nothing, OfflineOf(body), Nothing)
@@ -195,16 +195,16 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' The account must carry a currency other than the base currency.
         Dim accountCurrency = Convert.ToInt32(NumberOf(account, "TreeCurrID"))
         If accountCurrency <= 0 OrElse accountCurrency = baseCurrencyId Then _
-            Throw New VelratoWebRejection("WEB_CURRENCY_ACCOUNT_REQUIRED", "currency_account_id")
+            Throw New SilaWebRejection("WEB_CURRENCY_ACCOUNT_REQUIRED", "currency_account_id")
 
         ' A sheet that already has a foreign currency must match the account's currency.
         Dim sheetCurrency = Convert.ToInt32(NumberOf(sheetRow, "EsalCurrID"))
         If sheetCurrency <> 0 AndAlso sheetCurrency <> baseCurrencyId AndAlso sheetCurrency <> accountCurrency Then _
-            Throw New VelratoWebRejection("WEB_CURRENCY_MISMATCH", "currency_account_id")
+            Throw New SilaWebRejection("WEB_CURRENCY_MISMATCH", "currency_account_id")
         ' CurrName is NULL when the account's currency is missing or deleted, because of the left
         ' join.
         If IsDBNull(account("CurrName")) Then _
-            Throw New VelratoWebRejection("WEB_CURRENCY_RATE_MISSING", "rate")
+            Throw New SilaWebRejection("WEB_CURRENCY_RATE_MISSING", "rate")
 
         ' The saved rate is compared rounded to four decimals. Without the rates permission the entered
         ' rate must equal it; with the permission the entered rate is used.
@@ -216,11 +216,11 @@ Partial Public NotInheritable Class VelratoWebRequests
             rate = enteredRate
         Else
             If savedRate <= 0D Then _
-                Throw New VelratoWebRejection("WEB_CURRENCY_RATE_MISSING", "rate")
+                Throw New SilaWebRejection("WEB_CURRENCY_RATE_MISSING", "rate")
             ' The comparison is exact at four decimals. A saved 3.75004 rounds to 3.7500, so
             ' "3.75" passes and "3.7501" is refused.
             If enteredRate <> savedRate Then _
-                Throw New VelratoWebRejection("WEB_RATE_CHANGED", "rate")
+                Throw New SilaWebRejection("WEB_RATE_CHANGED", "rate")
             rate = savedRate
         End If
 
@@ -228,7 +228,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' permission and must belong to the sheet's opposite root.
         Dim boxId = Id(body, "cashbox_id", "cashbox_id", False)
         If boxId <= 0 Then boxId = user.KhazenaID
-        If boxId <= 0 Then Throw New VelratoWebRejection("WEB_CASHBOX_NOT_ALLOWED", "cashbox_id")
+        If boxId <= 0 Then Throw New SilaWebRejection("WEB_CASHBOX_NOT_ALLOWED", "cashbox_id")
         ' The user's card cashbox counts as their own, which skips the permission and the sheet
         ' root check.
         Dim own = boxId = user.KhazenaID OrElse boxId = UserCardBox(c, tx, user)
@@ -238,7 +238,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         If Not own Then RequireSheetParent(c, tx, sheetRow, boxTree, boxTree, boxId, "cashbox_id", user.Can("accounting.showalltree.access"))
         ' The same account cannot stand on both sides.
         If boxId = accountId Then _
-            Throw New VelratoWebRejection("WEB_ACCOUNT_UNAVAILABLE", "cashbox_id")
+            Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", "cashbox_id")
 
         Dim box = VelratoStoreRepository.Table(c, tx, "SELECT ISNULL(TreeCurrID,0) TreeCurrID,ISNULL(TreeNum,N'')+N'-'+ISNULL(TreeName,N'') DisplayName FROM dbo.TblTree WHERE TreeID=@a", "@a", boxId).Rows(0)
 
@@ -246,7 +246,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim boxCurrency = Convert.ToInt32(NumberOf(box, "TreeCurrID"))
         ' A cashbox with no currency counts as base currency.
         If boxCurrency <> 0 AndAlso boxCurrency <> baseCurrencyId Then _
-            Throw New VelratoWebRejection("WEB_CURRENCY_CROSS_IN_DESKTOP", "cashbox_id")
+            Throw New SilaWebRejection("WEB_CURRENCY_CROSS_IN_DESKTOP", "cashbox_id")
 
         ' Each leg takes the sheet's cost center or the user's; a missing one is refused only when the
         ' program requires cost centers.
@@ -256,12 +256,12 @@ Partial Public NotInheritable Class VelratoWebRequests
         If creditCostId <= 0 Then creditCostId = user.TreeCostID
         ' Missing cost centres are refused only when EnterTreeCost is exactly 1.
         If (debitCostId <= 0 OrElse creditCostId <= 0) AndAlso NumberOf(ProgRow(c, tx, user), "EnterTreeCost") = 1D Then _
-            Throw New VelratoWebRejection("WEB_COST_CENTER_REQUIRED", "sheet_id")
+            Throw New SilaWebRejection("WEB_COST_CENTER_REQUIRED", "sheet_id")
 
         ' This is the amount in the account's currency. For example, 150.25 at rate 3.7512 gives
         ' 563.6178, which is stored as 563.618 on both local legs.
         Dim currAmount = Amount(body, "amount", "amount", True)
-        If currAmount <= 0D Then Throw New VelratoWebRejection("WEB_AMOUNT_REQUIRED", "amount")
+        If currAmount <= 0D Then Throw New SilaWebRejection("WEB_AMOUNT_REQUIRED", "amount")
 
         ' The local leg is the rounded product: three decimals, half away from zero.
         Dim localAmount = ScreenRound(currAmount * rate, 3)
@@ -272,7 +272,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim baseCost = If(costObj Is Nothing OrElse IsDBNull(costObj), 0D, ScreenRound(Convert.ToDecimal(costObj, CultureInfo.InvariantCulture), 4))
         If baseCost <= 0D Then baseCost = 1D
 
-        Dim draft As New VelratoCurrencyEsalDraft With {
+        Dim draft As New SilaCurrencyEsalDraft With {
             .Kind = kind,
             .SheetId = CType(sheetRow!SheetID, Integer), .SheetName = CStr(sheetRow!SheetName), .NumberTable = Convert.ToString(sheetRow!TblNoName, CultureInfo.InvariantCulture),
             .BaseCurrencyId = baseCurrencyId,
@@ -313,7 +313,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             ' Only the first setup row by IDNumber is read. A zero in either account rejects the
             ' document.
             If setup.Rows.Count = 0 OrElse NumberOf(setup.Rows(0), "Rebah") = 0D OrElse NumberOf(setup.Rows(0), "Khasara") = 0D Then _
-                Throw New VelratoWebRejection("WEB_CURRENCY_SETUP", "kind")
+                Throw New SilaWebRejection("WEB_CURRENCY_SETUP", "kind")
             draft.ProfitAccountId = Convert.ToInt32(NumberOf(setup.Rows(0), "Rebah"))
             draft.LossAccountId = Convert.ToInt32(NumberOf(setup.Rows(0), "Khasara"))
         End If
@@ -342,7 +342,7 @@ Partial Public NotInheritable Class VelratoWebRequests
         ' A non-replacing tag, so empty dimensions leave the receipt untagged.
         TagReceipt(c, tx, esal.DocumentType, esal.EsalID, esal.QaidID, dims, False)
         Dim result = New Outcome With {.SheetID = esal.DocumentType, .DocumentID = esal.EsalID, .DocumentNo = esal.DocumentNo, .QaidID = esal.QaidID, .Posted = True}
-        If offline IsNot Nothing Then CompleteOffline(c, tx, offline, "TblEsal", "EsalID", esal.EsalID, esal.DocumentType, New List(Of VelratoWebRejection), result, Nothing)
+        If offline IsNot Nothing Then CompleteOffline(c, tx, offline, "TblEsal", "EsalID", esal.EsalID, esal.DocumentType, New List(Of SilaWebRejection), result, Nothing)
         Return result
     End Function
 
@@ -350,12 +350,12 @@ Partial Public NotInheritable Class VelratoWebRequests
     Private Shared Function SaveCurrencyDesktop(ByVal c As SqlClient.SqlConnection,
                                                 ByVal tx As SqlClient.SqlTransaction,
                                                 ByVal user As WebUser,
-                                                ByVal d As VelratoCurrencyEsalDraft,
+                                                ByVal d As SilaCurrencyEsalDraft,
                                                 ByVal dims As DocDims,
                                                 ByVal kind As Integer,
                                                 ByVal offline As OfflineCapture,
                                                 ByVal desktop As DesktopReview,
-                                                Optional ByVal charges As VelratoCurrencyEsalCharges = Nothing) As Outcome
+                                                Optional ByVal charges As SilaCurrencyEsalCharges = Nothing) As Outcome
         Dim shiftId = OpenShift(c, tx, user, desktop)
         ' The True flag and the review's effective date mark this save as unposted.
         Dim esal = VelratoReceiptEntryService.SaveWebCurrencyEsal(c, tx, d, CType(user.UserNo, Integer), shiftId, desktop.EffectiveDate, True, charges)
@@ -372,22 +372,22 @@ Partial Public NotInheritable Class VelratoWebRequests
                                                    ByVal body As Newtonsoft.Json.Linq.JObject,
                                                    ByVal kind As Integer,
                                                    ByVal user As WebUser,
-                                                   ByVal d As VelratoCurrencyEsalDraft) As VelratoCurrencyEsalCharges
+                                                   ByVal d As SilaCurrencyEsalDraft) As SilaCurrencyEsalCharges
         Dim t = body("charges")
         ' Absent or null means no charges. An empty array still yields a charges object and goes
         ' through balance validation.
         If t Is Nothing OrElse t.Type = Newtonsoft.Json.Linq.JTokenType.Null Then Return Nothing
-        If t.Type <> Newtonsoft.Json.Linq.JTokenType.Array Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "charges")
+        If t.Type <> Newtonsoft.Json.Linq.JTokenType.Array Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "charges")
 
         Dim list = CType(t, Newtonsoft.Json.Linq.JArray)
         ' The line count is capped at ImportMaxDocumentRows, which is 200.
-        If list.Count > ImportMaxDocumentRows Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "charges")
-        Dim charges As New VelratoCurrencyEsalCharges
+        If list.Count > ImportMaxDocumentRows Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "charges")
+        Dim charges As New SilaCurrencyEsalCharges
         Dim sequence = 0
         For Each item In list
             sequence += 1
             Dim line = TryCast(item, Newtonsoft.Json.Linq.JObject)
-            If line Is Nothing Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "charges")
+            If line Is Nothing Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "charges")
             Dim here = "charges[" & (sequence - 1).ToString(CultureInfo.InvariantCulture) & "]"
             Allow(line, here & ".", {"amount", "account_id", "pay_account_id", "load_on_cost", "currency_id", "rate", "note"})
 
@@ -404,7 +404,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 If ch.CurrID > 0 AndAlso ch.CurrID <> d.BaseCurrencyId Then
                     ch.CurrSarf = RateValue(line, "rate", here & ".rate")
                     If CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblCurrency WHERE CurrID=@c AND ISNULL(Del,0)=0", "@c", CInt(ch.CurrID)) <> 1 Then _
-                        Throw New VelratoWebRejection("WEB_CURRENCY_MISMATCH", here & ".currency_id")
+                        Throw New SilaWebRejection("WEB_CURRENCY_MISMATCH", here & ".currency_id")
                 End If
             End If
 
@@ -414,13 +414,13 @@ Partial Public NotInheritable Class VelratoWebRequests
                 ' A zero account_id is not looked up.
                 If acc.Value > 0 AndAlso
                    CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblTree t WHERE t.TreeID=@a AND ISNULL(t.Del,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)=0)", "@a", CInt(acc.Value)) <> 1 Then _
-                    Throw New VelratoWebRejection("WEB_ACCOUNT_UNAVAILABLE", here & "." & acc.Key)
+                    Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", here & "." & acc.Key)
             Next
             charges.Lines.Add(ch)
         Next
         Dim balanceError = VelratoCurrencyEsalChargeService.Validate(charges.Lines, kind = 19, d.BaseCurrencyId)
         ' The service's message is kept as the inner exception.
-        If balanceError <> "" Then Throw New VelratoWebRejection("WEB_INVALID_ENVELOPE", "charges", New InvalidOperationException(balanceError))
+        If balanceError <> "" Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "charges", New InvalidOperationException(balanceError))
         charges.Legs = VelratoCurrencyEsalChargeService.BuildLegs(charges.Lines, kind = 19, d.BaseCurrencyId)
         ' This is the cost centre of the cashbox leg. Kind 20 takes the debit one and every other
         ' kind takes the credit one. This matches the cashbox being debited when selling and

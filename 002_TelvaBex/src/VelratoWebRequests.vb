@@ -15,17 +15,17 @@ Partial Public NotInheritable Class VelratoWebRequests
         Dim rows As DataTable = VelratoStoreRepository.Table(c, tx, "SELECT ISNULL(SessionStatus,N'Draft') SessionStatus,ISNULL(DocumentNo,N'') DocumentNo,ISNULL(QaidID,0) QaidID FROM dbo.TblItemJardMemo WHERE JardSessionID=@s AND ISNULL(Del,0)<>1", "@s", documentId)
         ' Exactly one non-deleted memo row is required. Zero or duplicate rows are refused rather
         ' than guessed between.
-        If rows.Rows.Count <> 1 Then Throw New VelratoWebRejection("WEB_DOCUMENT_CHANGED", "document_id")
+        If rows.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_DOCUMENT_CHANGED", "document_id")
         Dim status As String = Convert.ToString(rows.Rows(0)("SessionStatus"), System.Globalization.CultureInfo.InvariantCulture)
         If String.Equals(status, "Approved", StringComparison.OrdinalIgnoreCase) Then
             ' NoSideEffects marks a replay, so ReleaseStockWaiters does nothing for it.
             Return New Outcome() With {.SheetID = sheetId, .DocumentID = documentId, .DocumentNo = Convert.ToString(rows.Rows(0)("DocumentNo"), System.Globalization.CultureInfo.InvariantCulture), .QaidID = Convert.ToInt64(NumberOf(rows.Rows(0), "QaidID")), .Posted = True, .NoSideEffects = True}
         End If
-        If Not String.Equals(status, "Draft", StringComparison.OrdinalIgnoreCase) Then Throw New VelratoWebRejection("WEB_DOCUMENT_CHANGED", "document_id")
-        Dim saved As VelratoItemJardMemoSaveResult = Nothing
+        If Not String.Equals(status, "Draft", StringComparison.OrdinalIgnoreCase) Then Throw New SilaWebRejection("WEB_DOCUMENT_CHANGED", "document_id")
+        Dim saved As SilaItemJardMemoSaveResult = Nothing
         ' The last argument is allowUncounted. It is true only when the count waits on a branch
         ' memo, so uncounted lines are accepted in that case alone.
-        Dim refusal As VelratoWebRejection = ApproveCountMemoDraft(c, tx, user, connectionString, documentId, saved, Nothing, CountWaitingIsBranchMemo(c, tx, documentId))
+        Dim refusal As SilaWebRejection = ApproveCountMemoDraft(c, tx, user, connectionString, documentId, saved, Nothing, CountWaitingIsBranchMemo(c, tx, documentId))
         If refusal IsNot Nothing Then Throw refusal
         ' The flag is set on a fresh approval too, so ReleaseStockWaiters skips this outcome as
         ' well.
@@ -35,12 +35,12 @@ Partial Public NotInheritable Class VelratoWebRequests
     ' Finalizes a batch count sheet (TblItemJardMemo draft) as the web user.
     ' Returns Nothing when the sheet is approved, or the refusal describing
     ' why it was not.
-    Friend Shared Function ApproveCountMemoDraft(ByVal c As SqlConnection, ByVal tx As SqlTransaction, ByVal user As WebUser, ByVal connectionString As String, ByVal sessionId As Long, ByRef result As VelratoItemJardMemoSaveResult, Optional ByVal approvedAt? As Date = Nothing, Optional ByVal allowUncounted As Boolean = False) As VelratoWebRejection
+    Friend Shared Function ApproveCountMemoDraft(ByVal c As SqlConnection, ByVal tx As SqlTransaction, ByVal user As WebUser, ByVal connectionString As String, ByVal sessionId As Long, ByRef result As SilaItemJardMemoSaveResult, Optional ByVal approvedAt? As Date = Nothing, Optional ByVal allowUncounted As Boolean = False) As SilaWebRejection
         ' Cleared first so a refused call never leaves a stale result with the caller.
         result = Nothing
         ' The permission is checked before anything is read or saved.
-        If Not CountApproveAllowed(user.Subject) Then Return New VelratoWebRejection("WEB_PERMISSION_DENIED", "kind")
-        Dim saved As VelratoItemJardMemoSaveResult = Nothing
+        If Not CountApproveAllowed(user.Subject) Then Return New SilaWebRejection("WEB_PERMISSION_DENIED", "kind")
+        Dim saved As SilaItemJardMemoSaveResult = Nothing
         ' The printed number is read on the caller's transaction before switching to the web user.
         Dim sheetNumber As String = CountPrintedNumber(c, tx, sessionId)
         Try
@@ -49,18 +49,18 @@ Partial Public NotInheritable Class VelratoWebRequests
             RunAsWebUser(c, tx, user, connectionString, Sub()
                                                             saved = New VelratoItemJardMemoSave().Save(sessionId, False, True, sheetNumber, approvedAt, allowUncounted)
                                                         End Sub, BatchCountRejectedCode)
-        Catch rejection As VelratoWebRejection When rejection.Code = BatchCountRejectedCode
+        Catch rejection As SilaWebRejection When rejection.Code = BatchCountRejectedCode
             Return rejection
         End Try
         ' A save that returns no result counts as a count rejection on document_id.
-        If saved Is Nothing Then Return New VelratoWebRejection(BatchCountRejectedCode, "document_id")
+        If saved Is Nothing Then Return New SilaWebRejection(BatchCountRejectedCode, "document_id")
         result = saved
         Return Nothing
     End Function
 
     ' Returns the inner message of a batch count rejection on a single line,
     ' or an empty string for any other refusal.
-    Friend Shared Function CountRefusalSentence(ByVal refusal As VelratoWebRejection) As String
+    Friend Shared Function CountRefusalSentence(ByVal refusal As SilaWebRejection) As String
         ' Whitespace runs, including line breaks, collapse to one space, so "Item 5\r\n  not
         ' counted" becomes "Item 5 not counted".
         If refusal Is Nothing OrElse refusal.Code <> BatchCountRejectedCode OrElse refusal.InnerException Is Nothing Then Return ""

@@ -57,7 +57,7 @@ Public NotInheritable Class VelratoWebSeats
     Private Shared perpetualReason As String = ""
 
     ''' <summary>وسيط بديل للاختبار؛ فارغ في الإنتاج فتُستخدم الخدمة الحقيقية.</summary>
-    Public Shared Property TestTransport As IVelratoWebSeatTransport
+    Public Shared Property TestTransport As ISilaWebSeatTransport
 
     ''' <summary>يُطلق عند وصول قرار جديد لمقاعد الكود الدائم.</summary>
     Friend Shared Event PerpetualServicesDecisionChanged As EventHandler
@@ -68,9 +68,9 @@ Public NotInheritable Class VelratoWebSeats
     Private Sub New()
     End Sub
 
-    Public Shared Function CurrentTransport() As IVelratoWebSeatTransport
+    Public Shared Function CurrentTransport() As ISilaWebSeatTransport
         ' A test transport overrides every route.
-        Dim forced As IVelratoWebSeatTransport = TestTransport
+        Dim forced As ISilaWebSeatTransport = TestTransport
         If forced IsNot Nothing Then Return forced
         ' When the service is not available, the NotVelrato route is returned with no seats.
         If Not VelratoWebAvailability.IsAvailable Then Return New VelratoWebNoSeatTransport(VelratoWebSeatRoute.NotVelrato)
@@ -104,7 +104,7 @@ Public NotInheritable Class VelratoWebSeats
 
     ''' <summary>هل يسمح المسار الحالي بدخول الويب؟ المسار الدائم يتبع قرار مركز التفعيل.</summary>
     Public Shared Function RouteAllowsWeb() As Boolean
-        Dim tr As IVelratoWebSeatTransport = CurrentTransport()
+        Dim tr As ISilaWebSeatTransport = CurrentTransport()
         Select Case tr.Route
             Case VelratoWebSeatRoute.Grouped, VelratoWebSeatRoute.Cloud
                 Return True
@@ -116,7 +116,7 @@ Public NotInheritable Class VelratoWebSeats
         End Select
     End Function
 
-    Private Shared Function PerpetualKeyOf(transport As IVelratoWebSeatTransport) As String
+    Private Shared Function PerpetualKeyOf(transport As ISilaWebSeatTransport) As String
         Dim perpetual As VelratoWebPerpetualSeatTransport = TryCast(transport, VelratoWebPerpetualSeatTransport)
         ' Non-perpetual transports get an identity-based key, so each instance keeps its own
         ' cached decision.
@@ -135,7 +135,7 @@ Public NotInheritable Class VelratoWebSeats
     End Function
 
     ''' <summary>يسجل جواب الخدمة للكود الدائم في الذاكرة وفي المخزن.</summary>
-    Friend Shared Sub NotePerpetualAnswer(transport As IVelratoWebSeatTransport, result As VelratoWebSeatResult)
+    Friend Shared Sub NotePerpetualAnswer(transport As ISilaWebSeatTransport, result As VelratoWebSeatResult)
         If transport Is Nothing OrElse transport.Route <> VelratoWebSeatRoute.Perpetual OrElse result Is Nothing Then Return
         Dim key As String = PerpetualKeyOf(transport)
         Dim writeAllowed As Boolean? = Nothing
@@ -179,7 +179,7 @@ Public NotInheritable Class VelratoWebSeats
 
     ''' <summary>آخر قرار معتمد من الذاكرة أو من المخزن.</summary>
     Friend Shared Function CachedPerpetualServicesAllowed() As Boolean
-        Dim tr As IVelratoWebSeatTransport = CurrentTransport()
+        Dim tr As ISilaWebSeatTransport = CurrentTransport()
         If tr Is Nothing OrElse tr.Route <> VelratoWebSeatRoute.Perpetual Then Return False
         Dim key As String = PerpetualKeyOf(tr)
         SyncLock perpetualGate
@@ -195,7 +195,7 @@ Public NotInheritable Class VelratoWebSeats
 
     ''' <summary>صواب إن سُمح بالخدمات، وخطأ إن كان الرفض بسبب «بلا خدمات»، وإلا لا قرار.</summary>
     Friend Shared Function ShellServicesDecision() As Boolean?
-        Dim tr As IVelratoWebSeatTransport = CurrentTransport()
+        Dim tr As ISilaWebSeatTransport = CurrentTransport()
         If tr Is Nothing OrElse tr.Route <> VelratoWebSeatRoute.Perpetual Then Return Nothing
         Dim key As String = PerpetualKeyOf(tr)
         Dim answer As Boolean? = Nothing
@@ -216,7 +216,7 @@ Public NotInheritable Class VelratoWebSeats
     End Function
 
     ''' <summary>قرار الخدمة للكود الدائم، ويُعاد السؤال عنه بعد انقضاء عمره.</summary>
-    Private Shared Function PerpetualConfirmed(transport As IVelratoWebSeatTransport) As Boolean
+    Private Shared Function PerpetualConfirmed(transport As ISilaWebSeatTransport) As Boolean
         Dim key As String = PerpetualKeyOf(transport)
         SyncLock perpetualGate
             ' A known answer is reused for PerpetualRecheck. If asked at 10:00, calls until 10:05
@@ -247,7 +247,7 @@ Public NotInheritable Class VelratoWebSeats
 
     ''' <summary>رسالة الإيقاف التي تُعرض في شاشة المقاعد.</summary>
     Public Shared Function RouteStopMessage() As String
-        Dim tr As IVelratoWebSeatTransport = CurrentTransport()
+        Dim tr As ISilaWebSeatTransport = CurrentTransport()
         If tr.Route = VelratoWebSeatRoute.Perpetual Then
             Dim key As String = PerpetualKeyOf(tr)
             Dim answer As Boolean? = Nothing
@@ -474,7 +474,7 @@ Public NotInheritable Class VelratoWebSeats
     End Function
 
     ''' <summary>يفعّل دخول المستخدم من الويب بربط مقعد، أو يوقفه ويفك مقعديه.</summary>
-    Public Shared Function SetUserWeb(repo As VelratoWebRepository, userNo As Long, enabled As Boolean, Optional transport As IVelratoWebSeatTransport = Nothing) As String
+    Public Shared Function SetUserWeb(repo As SilaWebRepository, userNo As Long, enabled As Boolean, Optional transport As ISilaWebSeatTransport = Nothing) As String
         If repo Is Nothing Then Throw New ArgumentNullException(NameOf(repo))
         ' The seat service takes an Integer user number, so values must fit in Integer. Zero and
         ' negatives are rejected.
@@ -519,7 +519,7 @@ Public NotInheritable Class VelratoWebSeats
         Return "أُوقف دخول المستخدم " & userNo.ToString(CultureInfo.InvariantCulture) & " من الويب وأُغلقت جلساته. " & If(web.Succeeded AndAlso ai.Succeeded, "أصبح مقعده متاحًا لمستخدم آخر.", "تعذر فك المقعد الآن؛ سيُفك تلقائيًا في المزامنة التالية.")
     End Function
 
-    Public Shared Function SetUserAi(repo As VelratoWebRepository, userNo As Long, enabled As Boolean, Optional transport As IVelratoWebSeatTransport = Nothing) As String
+    Public Shared Function SetUserAi(repo As SilaWebRepository, userNo As Long, enabled As Boolean, Optional transport As ISilaWebSeatTransport = Nothing) As String
         If repo Is Nothing Then Throw New ArgumentNullException(NameOf(repo))
         If userNo <= 0 OrElse userNo > Integer.MaxValue Then Throw New ArgumentException("اختر مستخدمًا حقيقيًا؛ المسؤول الافتراضي لا يدخل من الويب")
         If Not repo.CanAdminister() Then Throw New UnauthorizedAccessException("لا تملك صلاحية إدارة نوفا ويب")
@@ -551,7 +551,7 @@ Public NotInheritable Class VelratoWebSeats
         Return "أُوقف نوفا AI للمستخدم " & userNo.ToString(CultureInfo.InvariantCulture) & ". " & If(result.Succeeded, "أصبح مقعده متاحًا لمستخدم آخر.", "تعذر فك المقعد الآن؛ سيُفك تلقائيًا في المزامنة التالية.")
     End Function
 
-    Private Shared Function RefusalMessage(repo As VelratoWebRepository, result As VelratoWebSeatResult) As String
+    Private Shared Function RefusalMessage(repo As SilaWebRepository, result As VelratoWebSeatResult) As String
         ' Non-exhausted refusals use the result's own message.
         If result.Code <> "SEATS_EXHAUSTED" Then Return result.Message
         Dim holders As IList(Of String) = New List(Of String)()
@@ -563,7 +563,7 @@ Public NotInheritable Class VelratoWebSeats
         Return ExhaustedMessage(result.Kind, Math.Max(0, result.KindTotal), Math.Max(0, result.KindAssigned), holders)
     End Function
 
-    Private Shared Sub RequirePointsRoute(transport As IVelratoWebSeatTransport)
+    Private Shared Sub RequirePointsRoute(transport As ISilaWebSeatTransport)
         Select Case transport.Route
             Case VelratoWebSeatRoute.NotVelrato : Throw New UnauthorizedAccessException("نوفا ويب متاح في نظام نوفا فقط")
             Case VelratoWebSeatRoute.Legacy : Throw New InvalidOperationException(LegacyMessage)
@@ -600,12 +600,12 @@ Public NotInheritable Class VelratoWebSeats
         Return value IsNot Nothing AndAlso Convert.ToInt32(value, CultureInfo.InvariantCulture) = 1
     End Function
 
-    Public Shared Function Sync(connection As String, transport As IVelratoWebSeatTransport) As SyncReport
+    Public Shared Function Sync(connection As String, transport As ISilaWebSeatTransport) As SyncReport
         Dim report As New SyncReport() With {.Route = transport.Route}
         Using c As New SqlConnection(connection)
             c.Open()
             ' Without the schema, the report returns with Ran false and only a message.
-            If Not VelratoWebRepository.Ready(c, Nothing) OrElse Not HasSeatColumns(c) Then
+            If Not SilaWebRepository.Ready(c, Nothing) OrElse Not HasSeatColumns(c) Then
                 report.Message = "حدّث ربط نوفا ويب لتُحسب المقاعد"
                 Return report
             End If

@@ -103,7 +103,7 @@ Public NotInheritable Class VelratoWebSeatResult
 End Class
 
 Public NotInheritable Class VelratoWebNoSeatTransport
-    Implements IVelratoWebSeatTransport
+    Implements ISilaWebSeatTransport
 
     Private ReadOnly _route As VelratoWebSeatRoute
 
@@ -112,7 +112,7 @@ Public NotInheritable Class VelratoWebNoSeatTransport
     End Sub
 
     Public ReadOnly Property Route() As VelratoWebSeatRoute _
-        Implements IVelratoWebSeatTransport.Route
+        Implements ISilaWebSeatTransport.Route
         Get
             Return _route
         End Get
@@ -121,7 +121,7 @@ Public NotInheritable Class VelratoWebNoSeatTransport
     Public Function Execute(
         action As String, kind As String, userNo As Integer?) _
         As VelratoWebSeatResult _
-        Implements IVelratoWebSeatTransport.Execute
+        Implements ISilaWebSeatTransport.Execute
         Return VelratoWebSeatResult.Failure(
             If(_route = VelratoWebSeatRoute.NotVelrato, "NOT_VELRATO", "LEGACY"), "")
     End Function
@@ -129,10 +129,10 @@ Public NotInheritable Class VelratoWebNoSeatTransport
 End Class
 
 Public NotInheritable Class VelratoWebGroupedSeatTransport
-    Implements IVelratoWebSeatTransport
+    Implements ISilaWebSeatTransport
 
     Public ReadOnly Property Route() As VelratoWebSeatRoute _
-        Implements IVelratoWebSeatTransport.Route
+        Implements ISilaWebSeatTransport.Route
         Get
             Return VelratoWebSeatRoute.Grouped
         End Get
@@ -141,7 +141,7 @@ Public NotInheritable Class VelratoWebGroupedSeatTransport
     Public Function Execute(
         action As String, kind As String, userNo As Integer?) _
         As VelratoWebSeatResult _
-        Implements IVelratoWebSeatTransport.Execute
+        Implements ISilaWebSeatTransport.Execute
         Return ExecuteActivation(action, kind, userNo, "GROUPED_CONTEXT_REQUIRED")
     End Function
 
@@ -192,10 +192,10 @@ Public NotInheritable Class VelratoWebGroupedSeatTransport
 End Class
 
 Public NotInheritable Class VelratoWebPerpetualSeatTransport
-    Implements IVelratoWebSeatTransport
+    Implements ISilaWebSeatTransport
 
     Public ReadOnly Property Route() As VelratoWebSeatRoute _
-        Implements IVelratoWebSeatTransport.Route
+        Implements ISilaWebSeatTransport.Route
         Get
             Return VelratoWebSeatRoute.Perpetual
         End Get
@@ -216,7 +216,7 @@ Public NotInheritable Class VelratoWebPerpetualSeatTransport
     Public Function Execute(
         action As String, kind As String, userNo As Integer?) _
         As VelratoWebSeatResult _
-        Implements IVelratoWebSeatTransport.Execute
+        Implements ISilaWebSeatTransport.Execute
         Try
             Return VelratoWebGroupedSeatTransport.ExecuteActivation(
                 action, kind, userNo,
@@ -254,10 +254,10 @@ Public NotInheritable Class VelratoWebCloudSeatReply
 End Class
 
 Public NotInheritable Class VelratoWebCloudSeatTransport
-    Implements IVelratoWebSeatTransport
+    Implements ISilaWebSeatTransport
 
     Public ReadOnly Property Route() As VelratoWebSeatRoute _
-        Implements IVelratoWebSeatTransport.Route
+        Implements ISilaWebSeatTransport.Route
         Get
             Return VelratoWebSeatRoute.Cloud
         End Get
@@ -266,7 +266,7 @@ Public NotInheritable Class VelratoWebCloudSeatTransport
     Public Function Execute(
         action As String, kind As String, userNo As Integer?) _
         As VelratoWebSeatResult _
-        Implements IVelratoWebSeatTransport.Execute
+        Implements ISilaWebSeatTransport.Execute
         Dim company = VelratoCloudRuntime.SelectedCloudCompany
         ' No request is sent without a real company id. Guid.Empty is treated the same as no
         ' company.
@@ -318,7 +318,7 @@ Public NotInheritable Class VelratoWebCloudSeatTransport
 End Class
 
 Public NotInheritable Class VelratoWebMemorySeatTransport
-    Implements IVelratoWebSeatTransport
+    Implements ISilaWebSeatTransport
 
     Private ReadOnly gate As New Object()
 
@@ -350,7 +350,7 @@ Public NotInheritable Class VelratoWebMemorySeatTransport
     End Sub
 
     Public ReadOnly Property Route() As VelratoWebSeatRoute _
-        Implements IVelratoWebSeatTransport.Route
+        Implements ISilaWebSeatTransport.Route
         Get
             Return RouteValue
         End Get
@@ -398,7 +398,7 @@ Public NotInheritable Class VelratoWebMemorySeatTransport
     Public Function Execute(
         action As String, kind As String, userNo As Integer?) _
         As VelratoWebSeatResult _
-        Implements IVelratoWebSeatTransport.Execute
+        Implements ISilaWebSeatTransport.Execute
         SyncLock gate
             ' Every call is recorded before any refusal, including calls on routes without
             ' seats.

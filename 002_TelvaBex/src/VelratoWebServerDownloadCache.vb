@@ -28,18 +28,18 @@ Friend NotInheritable Class VelratoWebServerDownloadCache
     End Function
 
     ''' <summary>يُرجع مجلد النسخة والتجزئة المذكورتين في info.</summary>
-    Public Shared Function SetupFolder(info As VelratoWebServerVersionInfo) As String
+    Public Shared Function SetupFolder(info As SilaWebServerVersionInfo) As String
         Return Path.Combine(Root(), info.Version, info.Sha256)
     End Function
 
     ''' <summary>يُرجع المسار المتوقع لمثبّت سيلا ويب الموصوف في info.</summary>
-    Public Shared Function SetupPath(info As VelratoWebServerVersionInfo) As String
+    Public Shared Function SetupPath(info As SilaWebServerVersionInfo) As String
         Return Path.Combine(SetupFolder(info), SetupFileName)
     End Function
 
     ''' <summary>يفتح المثبّت المحفوظ للقراءة إن طابقت تجزئته وإصداره ما في info، وإلا يحذفه ويُرجع Nothing.
     ''' يُرجع Nothing أيضاً عند غياب الملف أو تعذر قراءته.</summary>
-    Friend Shared Function TryOpenValid(info As VelratoWebServerVersionInfo) As FileStream
+    Friend Shared Function TryOpenValid(info As SilaWebServerVersionInfo) As FileStream
         Dim setupFile = SetupPath(info)
         Try
             If Not File.Exists(setupFile) Then Return Nothing
@@ -86,7 +86,7 @@ Friend NotInheritable Class VelratoWebServerDownloadCache
     End Function
 
     ''' <summary>يُنشئ مجلد النسخة والتجزئة ويُرجع مساره، أو نصاً فارغاً إن تعذر إنشاؤه.</summary>
-    Friend Shared Function PrepareFolder(info As VelratoWebServerVersionInfo) As String
+    Friend Shared Function PrepareFolder(info As SilaWebServerVersionInfo) As String
         Try
             Dim folder = SetupFolder(info)
             Directory.CreateDirectory(folder)
@@ -101,7 +101,7 @@ Friend NotInheritable Class VelratoWebServerDownloadCache
 
     ''' <summary>ينقل <paramref name="partialPath"/> إلى موضع المثبّت، ثم يكتب <c>latest.txt</c>
     ''' ويحذف مجلدات النسخ الأخرى. يُرجع False عند خطأ في الملفات.</summary>
-    Friend Shared Function Commit(partialPath As String, info As VelratoWebServerVersionInfo) As Boolean
+    Friend Shared Function Commit(partialPath As String, info As SilaWebServerVersionInfo) As Boolean
         Try
             Dim finalPath = SetupPath(info)
             ' File.Move throws if the destination exists, so any old copy is deleted first.
@@ -123,7 +123,7 @@ Friend NotInheritable Class VelratoWebServerDownloadCache
     End Function
 
     ''' <summary>يُرجع بيانات <c>latest.txt</c> في الجذر، أو Nothing عند غيابه أو تعذر قراءته.</summary>
-    Friend Shared Function ReadLatest() As VelratoWebServerVersionInfo
+    Friend Shared Function ReadLatest() As SilaWebServerVersionInfo
         Try
             Dim latestFile = Path.Combine(Root(), LatestFileName)
             If Not File.Exists(latestFile) Then Return Nothing
@@ -136,7 +136,7 @@ Friend NotInheritable Class VelratoWebServerDownloadCache
 
     ''' <summary>يحذف مجلدات النسخ الأخرى، ومجلدات التجزئات الأخرى للنسخة <paramref name="keep"/>،
     ''' فلا يبقى إلا المحفوظ حالياً.</summary>
-    Private Shared Sub Prune(keep As VelratoWebServerVersionInfo)
+    Private Shared Sub Prune(keep As SilaWebServerVersionInfo)
         Try
             For Each folders In Directory.GetDirectories(Root())
                 Dim version = Path.GetFileName(folders)

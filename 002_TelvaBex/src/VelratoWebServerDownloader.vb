@@ -56,7 +56,7 @@ Friend NotInheritable Class VelratoWebServerDownloader
                host.EndsWith(".dropboxusercontent.com", StringComparison.Ordinal)
     End Function
 
-    Public Shared Function ParseVersionFile(text As String) As VelratoWebServerVersionInfo
+    Public Shared Function ParseVersionFile(text As String) As SilaWebServerVersionInfo
         ' The BOM is stripped and blank lines are dropped. The first three remaining lines are
         ' version, hash and URL, and any further lines are ignored.
         Dim lines = If(text, "").TrimStart(ChrW(&HFEFF)) _
@@ -64,7 +64,7 @@ Friend NotInheritable Class VelratoWebServerDownloader
             .Select(Function(l) l.Trim()) _
             .Where(Function(l) l <> "").ToArray()
         If lines.Length < 3 Then Return Nothing
-        Dim info As New VelratoWebServerVersionInfo With {
+        Dim info As New SilaWebServerVersionInfo With {
             .Version = lines(0),
             .Sha256 = lines(1).ToLowerInvariant(),
             .Url = lines(2)}
@@ -112,7 +112,7 @@ Friend NotInheritable Class VelratoWebServerDownloader
                 ServicePointManager.SecurityProtocol Or SecurityProtocolType.Tls12
             Using http = NewClient()
                 report("يقرأ آخر إصدار من خادم سيلا ويب…")
-                Dim versionInfo As VelratoWebServerVersionInfo
+                Dim versionInfo As SilaWebServerVersionInfo
                 Try
                     versionInfo = ParseVersionFile(Encoding.UTF8.GetString(
                         Download(http, versionFileUrl, MaxVersionFileBytes, Nothing, token)))
@@ -276,37 +276,37 @@ Friend NotInheritable Class VelratoWebServerDownloader
             .Message = "لا يوجد إنترنت؛ استُعمل ملف خادم سيلا ويب " & latest.Version & " المحفوظ على هذا الجهاز (متحقق من بصمته)."}
     End Function
 
-    Public Shared Function DownloadAndInstall(progress As Action(Of String)) As VelratoWebProvisionResult
+    Public Shared Function DownloadAndInstall(progress As Action(Of String)) As SilaWebProvisionResult
         ' No cancellation is possible here. Disposal after installation releases the lock and
         ' removes a temporary folder.
         Using prepared = Prepare(progress, Threading.CancellationToken.None)
-            If Not prepared.Ok Then Return New VelratoWebProvisionResult(False, prepared.Message)
-            If prepared.Current Then Return New VelratoWebProvisionResult(True, prepared.Message)
+            If Not prepared.Ok Then Return New SilaWebProvisionResult(False, prepared.Message)
+            If prepared.Current Then Return New SilaWebProvisionResult(True, prepared.Message)
             If progress IsNot Nothing Then
                 progress("يثبّت خادم سيلا ويب " & prepared.Version & " (يطلب ويندوز إذن المسؤول للتثبيت)…")
             End If
             Try
                 Return InstallOutcome(RunInstaller(prepared.SetupPath, prepared.Version), prepared.Version)
             Catch ex As VelratoWebUacDeclinedException
-                Return New VelratoWebProvisionResult(False,
+                Return New SilaWebProvisionResult(False,
                     "لم يُمنح إذن المسؤول، فلم يُثبَّت خادم سيلا ويب. اضغط «خادم سيلا ويب» مرة أخرى ووافق على طلب ويندوز.")
             Catch ex As Exception When TypeOf ex Is UnauthorizedAccessException OrElse
                                      TypeOf ex Is Win32Exception OrElse
                                      TypeOf ex Is InvalidOperationException
-                Return New VelratoWebProvisionResult(False,
+                Return New SilaWebProvisionResult(False,
                     "تعذر تثبيت خادم سيلا ويب على هذا الجهاز. ثبّته من ملف تثبيت سيلا على الجهاز الرئيسي.")
             End Try
         End Using
     End Function
 
-    Friend Shared Function InstallOutcome(exitCode As Integer, version As String) As VelratoWebProvisionResult
+    Friend Shared Function InstallOutcome(exitCode As Integer, version As String) As SilaWebProvisionResult
         Dim installed = VelratoWebLocalServer.Locate()
         ' Success needs exit code 0 and an installed version exactly equal to the one prepared.
         If exitCode = 0 AndAlso installed IsNot Nothing AndAlso CompareVersions(installed.Version, version) = 0 Then
-            Return New VelratoWebProvisionResult(True, "ثُبّت خادم سيلا ويب " & version & " على هذا الجهاز.")
+            Return New SilaWebProvisionResult(True, "ثُبّت خادم سيلا ويب " & version & " على هذا الجهاز.")
         End If
         Dim reason = ReadSetupFailureReason(ReadSetupLog())
-        Return New VelratoWebProvisionResult(False,
+        Return New SilaWebProvisionResult(False,
             "لم يكتمل تثبيت خادم سيلا ويب (رمز " & exitCode.ToString(CultureInfo.InvariantCulture) & ")." &
             If(reason.Length > 0, " السبب: " & reason, " سجل التثبيت: " & SetupLogPath()) &
             " عالج السبب ثم اضغط «تشغيل سيلا ويب».")

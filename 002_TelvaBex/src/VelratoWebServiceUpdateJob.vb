@@ -30,7 +30,7 @@ Friend NotInheritable Class VelratoWebServiceUpdateJob
     ''' <summary>
     ''' Runs the local VelratoWebServer update pipeline described by the service job payload.
     ''' </summary>
-    Public Shared Function Run(manifestUrl As String) As VelratoServiceJobOutcome
+    Public Shared Function Run(manifestUrl As String) As SilaServiceJobOutcome
         Try
             ' The URL is checked before anything else, so a rejected URL fails without
             ' locating the server or starting PowerShell.
@@ -65,7 +65,7 @@ Friend NotInheritable Class VelratoWebServiceUpdateJob
         End Try
     End Function
 
-    Private Shared Function RunDirect(updateScript As String, manifestUrl As String) As VelratoServiceJobOutcome
+    Private Shared Function RunDirect(updateScript As String, manifestUrl As String) As SilaServiceJobOutcome
         Try
             Dim arguments = "-NoProfile -ExecutionPolicy Bypass -File " & VelratoWebLocalServer.Quote(updateScript) &
                 " -ManifestUrl " & VelratoWebLocalServer.Quote(manifestUrl)
@@ -114,7 +114,7 @@ Friend NotInheritable Class VelratoWebServiceUpdateJob
         End Try
     End Function
 
-    Private Shared Function RunElevated(elevatedScript As String, manifestUrl As String) As VelratoServiceJobOutcome
+    Private Shared Function RunElevated(elevatedScript As String, manifestUrl As String) As SilaServiceJobOutcome
         ' A new GUID in the name stops concurrent runs from sharing a result file. The Finally
         ' block deletes the file on every path.
         Dim actionResultPath As String = Path.Combine(Path.GetTempPath(), "silaweb-update-" & Guid.NewGuid().ToString("N") & ".txt")
@@ -210,11 +210,11 @@ Friend NotInheritable Class VelratoWebServiceUpdateJob
     ''' ResultCode is 0 for success and 1 for every failure; the detail is carried only in
     ''' ResultText.
     ''' </summary>
-    Private Shared Function Ok(text As String) As VelratoServiceJobOutcome
-        Return New VelratoServiceJobOutcome With {.Success = True, .ResultCode = ResultOk, .ResultText = text, .RowsAffected = Nothing}
+    Private Shared Function Ok(text As String) As SilaServiceJobOutcome
+        Return New SilaServiceJobOutcome With {.Success = True, .ResultCode = ResultOk, .ResultText = text, .RowsAffected = Nothing}
     End Function
 
-    Private Shared Function Failed(text As String) As VelratoServiceJobOutcome
-        Return New VelratoServiceJobOutcome With {.Success = False, .ResultCode = ResultFailed, .ResultText = text}
+    Private Shared Function Failed(text As String) As SilaServiceJobOutcome
+        Return New SilaServiceJobOutcome With {.Success = False, .ResultCode = ResultFailed, .ResultText = text}
     End Function
 End Class

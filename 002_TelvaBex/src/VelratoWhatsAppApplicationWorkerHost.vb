@@ -6,7 +6,7 @@ Friend NotInheritable Class VelratoWhatsAppApplicationWorkerHost
     ''' <summary>
     ''' One owner per process. Every start, stop and quiescence request goes through it.
     ''' </summary>
-    Private Shared ReadOnly Owner As New VelratoWhatsAppApplicationWorkerOwner()
+    Private Shared ReadOnly Owner As New SilaWhatsAppApplicationWorkerOwner()
 
     Private Sub New()
     End Sub
@@ -14,11 +14,11 @@ Friend NotInheritable Class VelratoWhatsAppApplicationWorkerHost
     ''' <summary>
     ''' Never throws. A creation failure returns the runtime's own code and message.
     ''' </summary>
-    Friend Shared Function EnsureStarted() As VelratoWhatsAppApplicationWorkerStartResult
+    Friend Shared Function EnsureStarted() As SilaWhatsAppApplicationWorkerStartResult
         Try
             Dim runtimeResult = VelratoWhatsAppRuntimeComposition.TryCreate(Nothing, Nothing)
             If Not runtimeResult.Succeeded Then
-                Return New VelratoWhatsAppApplicationWorkerStartResult With {
+                Return New SilaWhatsAppApplicationWorkerStartResult With {
                     .IsRunning = False,
                     .DiagnosticCode = runtimeResult.DiagnosticCode,
                     .UserMessageArabic = runtimeResult.UserMessageArabic
@@ -42,19 +42,19 @@ Friend NotInheritable Class VelratoWhatsAppApplicationWorkerHost
     ''' </summary>
     Friend Shared Function EnsureStartedForTests(recoveryPending As Func(Of Boolean),
                                                 ensureOwned As Func(Of Boolean),
-                                                disposeUnadopted As Action) As VelratoWhatsAppApplicationWorkerStartResult
+                                                disposeUnadopted As Action) As SilaWhatsAppApplicationWorkerStartResult
         Return CompleteStart(recoveryPending, ensureOwned, disposeUnadopted)
     End Function
 
     Private Shared Function CompleteStart(recoveryPending As Func(Of Boolean),
                                           ensureOwned As Func(Of Boolean),
-                                          disposeUnadopted As Action) As VelratoWhatsAppApplicationWorkerStartResult
+                                          disposeUnadopted As Action) As SilaWhatsAppApplicationWorkerStartResult
         Try
             ' Checked before adoption, so a runtime still waiting for key recovery never starts
             ' sending.
             If recoveryPending() Then
                 SafeDispose(disposeUnadopted)
-                Return New VelratoWhatsAppApplicationWorkerStartResult With {
+                Return New SilaWhatsAppApplicationWorkerStartResult With {
                     .IsRunning = False,
                     .DiagnosticCode = "WA_SESSION_KEY_RECOVERY_REQUIRED",
                     .UserMessageArabic = "يلزم إكمال استعادة مفتاح جلسة واتساب قبل تشغيل الإرسال."
@@ -82,8 +82,8 @@ Friend NotInheritable Class VelratoWhatsAppApplicationWorkerHost
         End If
     End Sub
 
-    Private Shared Function WorkerStartFailedResult() As VelratoWhatsAppApplicationWorkerStartResult
-        Return New VelratoWhatsAppApplicationWorkerStartResult With {
+    Private Shared Function WorkerStartFailedResult() As SilaWhatsAppApplicationWorkerStartResult
+        Return New SilaWhatsAppApplicationWorkerStartResult With {
             .IsRunning = False,
             .DiagnosticCode = "WA_WORKER_START_FAILED",
             .UserMessageArabic = "تعذر تشغيل عامل إرسال واتساب. ستبقى الرسائل محفوظة في الطابور حتى إعادة تشغيله."
@@ -107,12 +107,12 @@ Friend NotInheritable Class VelratoWhatsAppApplicationWorkerHost
         Return Owner.StopForLostLinkAsync()
     End Function
 
-    Friend Shared Function CreateQuiescenceController(ownerKey As String) As IVelratoWhatsAppWorkerQuiescenceController
+    Friend Shared Function CreateQuiescenceController(ownerKey As String) As ISilaWhatsAppWorkerQuiescenceController
         Return New VelratoWhatsAppApplicationWorkerQuiescenceController(Owner, ownerKey)
     End Function
 
-    Private Shared Function RunningResult(isRunning As Boolean) As VelratoWhatsAppApplicationWorkerStartResult
-        Return New VelratoWhatsAppApplicationWorkerStartResult With {
+    Private Shared Function RunningResult(isRunning As Boolean) As SilaWhatsAppApplicationWorkerStartResult
+        Return New SilaWhatsAppApplicationWorkerStartResult With {
             .IsRunning = isRunning,
             .DiagnosticCode = If(isRunning, String.Empty, "WA_WORKER_START_FAILED"),
             .UserMessageArabic = If(isRunning, String.Empty,

@@ -15,7 +15,7 @@ Public NotInheritable Class VelratoWhatsAppAttachmentPolicy
     ''' Checks run in order: kind, media type, declared size, real byte count. The first failure's
     ''' code is returned, and Nothing means the attachment passes.
     ''' </summary>
-    Public Shared Function ValidateMetadata(attachment As VelratoWhatsAppOutboxAttachment) As String
+    Public Shared Function ValidateMetadata(attachment As SilaWhatsAppOutboxAttachment) As String
         If attachment Is Nothing Then Return "WA_ATTACHMENT_MISSING"
         ' Kind matching is trimmed and case-insensitive, so " image " is accepted.
         Dim kind = (If(attachment.AttachmentKind, String.Empty)).Trim()

@@ -5,10 +5,10 @@ Imports System.Security.Cryptography
 Imports System.Text
 
 Public NotInheritable Class VelratoWhatsAppCampaignRepository
-    Implements IVelratoWhatsAppCampaignStore
+    Implements ISilaWhatsAppCampaignStore
 
     Private ReadOnly _connectionString As String
-    Private ReadOnly _authorizationPolicy As IVelratoWhatsAppQueueAuthorizationPolicy
+    Private ReadOnly _authorizationPolicy As ISilaWhatsAppQueueAuthorizationPolicy
     ''' <summary>
     ''' One diagnostic for every mismatch between a resubmission and the stored batch.
     ''' </summary>
@@ -21,7 +21,7 @@ Public NotInheritable Class VelratoWhatsAppCampaignRepository
     Friend Shared Property AfterAcquireBatchLockForTests As Action(Of Guid)
     Friend Shared Property BeforeAcquireMediaBlobLockForTests As Action(Of String)
 
-    Public Sub New(connectionString As String, authorizationPolicy As IVelratoWhatsAppQueueAuthorizationPolicy)
+    Public Sub New(connectionString As String, authorizationPolicy As ISilaWhatsAppQueueAuthorizationPolicy)
         If String.IsNullOrWhiteSpace(connectionString) Then Throw New ArgumentException("A SQL connection string is required.", NameOf(connectionString))
         If authorizationPolicy Is Nothing Then Throw New ArgumentNullException(NameOf(authorizationPolicy))
         _connectionString = connectionString
@@ -33,7 +33,7 @@ Public NotInheritable Class VelratoWhatsAppCampaignRepository
     ''' id without writing anything. Any difference throws BatchConflictDiagnostic. All input is
     ''' validated before the database is opened.
     ''' </summary>
-    Public Function CreateBatch(options As VelratoWhatsAppBatchOptions, requests As IReadOnlyList(Of VelratoWhatsAppEnqueueRequest)) As Guid Implements IVelratoWhatsAppCampaignStore.CreateBatch
+    Public Function CreateBatch(options As VelratoWhatsAppBatchOptions, requests As IReadOnlyList(Of SilaWhatsAppEnqueueRequest)) As Guid Implements ISilaWhatsAppCampaignStore.CreateBatch
         ValidateOptions(options)
         Dim prepared = PrepareRequests(options.BatchId, requests)
 
@@ -76,7 +76,7 @@ Public NotInheritable Class VelratoWhatsAppCampaignRepository
         End Using
     End Function
 
-    Public Function GetBatch(batchId As Guid) As VelratoWhatsAppBatchSummary Implements IVelratoWhatsAppCampaignStore.GetBatch
+    Public Function GetBatch(batchId As Guid) As VelratoWhatsAppBatchSummary Implements ISilaWhatsAppCampaignStore.GetBatch
         If batchId = Guid.Empty Then Throw New ArgumentException("A batch id is required.", NameOf(batchId))
 
         Using connection As New SqlConnection(_connectionString)
@@ -122,11 +122,11 @@ Public NotInheritable Class VelratoWhatsAppCampaignRepository
         End Using
     End Function
 
-    Public Function Pause(batchId As Guid) As Boolean Implements IVelratoWhatsAppCampaignStore.Pause
+    Public Function Pause(batchId As Guid) As Boolean Implements ISilaWhatsAppCampaignStore.Pause
         Return ChangePauseState(batchId, True)
     End Function
 
-    Public Function [Resume](batchId As Guid) As Boolean Implements IVelratoWhatsAppCampaignStore.Resume
+    Public Function [Resume](batchId As Guid) As Boolean Implements ISilaWhatsAppCampaignStore.Resume
         Return ChangePauseState(batchId, False)
     End Function
 
@@ -135,7 +135,7 @@ Public NotInheritable Class VelratoWhatsAppCampaignRepository
     ''' or not Pending, Active or Paused. Steps run under the batch lock: mark the batch, cancel
     ''' pending rows one by one with events, then flag rows that are in flight.
     ''' </summary>
-    Public Function Cancel(batchId As Guid) As Boolean Implements IVelratoWhatsAppCampaignStore.Cancel
+    Public Function Cancel(batchId As Guid) As Boolean Implements ISilaWhatsAppCampaignStore.Cancel
         If batchId = Guid.Empty Then Return False
 
         Using connection As New SqlConnection(_connectionString)
@@ -208,7 +208,7 @@ Public NotInheritable Class VelratoWhatsAppCampaignRepository
     ''' must share one trimmed device fingerprint and one user id, because the batch stores a
     ''' single creator.
     ''' </summary>
-    Private Function PrepareRequests(batchId As Guid, requests As IReadOnlyList(Of VelratoWhatsAppEnqueueRequest)) As List(Of PreparedRequest)
+    Private Function PrepareRequests(batchId As Guid, requests As IReadOnlyList(Of SilaWhatsAppEnqueueRequest)) As List(Of PreparedRequest)
         If requests Is Nothing OrElse requests.Count = 0 Then Throw New ArgumentException("At least one campaign request is required.", NameOf(requests))
         Dim prepared As New List(Of PreparedRequest)(requests.Count)
         Dim recipients As New HashSet(Of String)(StringComparer.Ordinal)
@@ -233,7 +233,7 @@ Public NotInheritable Class VelratoWhatsAppCampaignRepository
             Dim recipient = VelratoWhatsAppE164.Normalize(request.RecipientE164)
             ' Duplicates are detected after E.164 normalisation, with an ordinal comparison.
             If Not recipients.Add(recipient) Then Throw New InvalidOperationException("VELRATO_WHATSAPP_BATCH_DUPLICATE_RECIPIENT")
-            Dim attachment As VelratoWhatsAppOutboxAttachment = Nothing
+            Dim attachment As SilaWhatsAppOutboxAttachment = Nothing
             Dim hash As String = Nothing
             If request.Attachment IsNot Nothing Then
                 ' The clone's bytes are hashed and stored, so later changes by the caller to
@@ -278,11 +278,11 @@ Public NotInheritable Class VelratoWhatsAppCampaignRepository
     ''' Returns a validated copy with ActualSizeBytes taken from the copied array. The file name
     ''' must be a bare name of at most 255 characters, matching the attachment column size.
     ''' </summary>
-    Private Shared Function CloneAndValidateAttachment(source As VelratoWhatsAppOutboxAttachment) As VelratoWhatsAppOutboxAttachment
+    Private Shared Function CloneAndValidateAttachment(source As SilaWhatsAppOutboxAttachment) As SilaWhatsAppOutboxAttachment
         Dim bytes = source.TemporaryBytes
         Dim clonedBytes As Byte() = Nothing
         If bytes IsNot Nothing Then clonedBytes = CType(bytes.Clone(), Byte())
-        Dim clone As New VelratoWhatsAppOutboxAttachment With {
+        Dim clone As New SilaWhatsAppOutboxAttachment With {
             .AttachmentKind = source.AttachmentKind,
             .SafeFileName = source.SafeFileName,
             .MimeType = source.MimeType,
@@ -385,7 +385,7 @@ Public NotInheritable Class VelratoWhatsAppCampaignRepository
         End If
     End Sub
 
-    Private Shared Sub InsertBatch(connection As SqlConnection, transaction As SqlTransaction, options As VelratoWhatsAppBatchOptions, firstRequest As VelratoWhatsAppEnqueueRequest)
+    Private Shared Sub InsertBatch(connection As SqlConnection, transaction As SqlTransaction, options As VelratoWhatsAppBatchOptions, firstRequest As SilaWhatsAppEnqueueRequest)
         Using command As New SqlCommand("INSERT dbo.TblWhatsAppBatch(BatchId,Status,ValidateNumbers,RetryDefiniteFailures,DelayMinSeconds,DelayMaxSeconds,PauseEveryCount,PauseMinSeconds,PauseMaxSeconds,PauseRequested,CancellationRequested,CreatedBy,CreatedDeviceFingerprint) VALUES(@Batch,@Status,@Validate,@Retry,@DelayMin,@DelayMax,@PauseEvery,@PauseMin,@PauseMax,0,0,@User,@Device)", connection, transaction)
             command.Parameters.Add("@Batch", SqlDbType.UniqueIdentifier).Value = options.BatchId
             command.Parameters.Add("@Status", SqlDbType.TinyInt).Value = CByte(VelratoWhatsAppBatchStatus.Pending)
@@ -478,14 +478,14 @@ Public NotInheritable Class VelratoWhatsAppCampaignRepository
             InsertSharedAttachment(connection, transaction, outboxId, blobId, item.Attachment, item.AttachmentHash)
         End If
 
-        VelratoWhatsAppQueueRepository.AppendEvent(connection, transaction, outboxId, Nothing, VelratoWhatsAppJobStatus.Pending, 0, Nothing, Nothing, item.Request.CreatingDeviceFingerprint.Trim(), item.Request.UserId)
+        SilaWhatsAppQueueRepository.AppendEvent(connection, transaction, outboxId, Nothing, VelratoWhatsAppJobStatus.Pending, 0, Nothing, Nothing, item.Request.CreatingDeviceFingerprint.Trim(), item.Request.UserId)
     End Sub
 
     ''' <summary>
     ''' NUL separators keep fields from running together. Without them, name "a" with MIME "bc"
     ''' and name "ab" with MIME "c" would collide.
     ''' </summary>
-    Private Shared Function MediaBlobCacheKey(attachment As VelratoWhatsAppOutboxAttachment, hash As String) As String
+    Private Shared Function MediaBlobCacheKey(attachment As SilaWhatsAppOutboxAttachment, hash As String) As String
         Return hash & ControlChars.NullChar & attachment.SafeFileName & ControlChars.NullChar & attachment.MimeType & ControlChars.NullChar & attachment.SizeBytes.ToString(CultureInfo.InvariantCulture)
     End Function
 
@@ -494,7 +494,7 @@ Public NotInheritable Class VelratoWhatsAppCampaignRepository
     ''' same hash. The per-hash app lock serialises creators across batches, and
     ''' UPDLOCK,HOLDLOCK keeps the row fixed until commit.
     ''' </summary>
-    Private Shared Function GetOrCreateMediaBlob(connection As SqlConnection, transaction As SqlTransaction, attachment As VelratoWhatsAppOutboxAttachment, hash As String) As Long
+    Private Shared Function GetOrCreateMediaBlob(connection As SqlConnection, transaction As SqlTransaction, attachment As SilaWhatsAppOutboxAttachment, hash As String) As Long
         Dim beforeBlobLock = BeforeAcquireMediaBlobLockForTests
         If beforeBlobLock IsNot Nothing Then beforeBlobLock(hash)
         AcquireMediaBlobLock(connection, transaction, hash)
@@ -565,7 +565,7 @@ Public NotInheritable Class VelratoWhatsAppCampaignRepository
     ''' The attachment row stores no bytes, which live only in the shared blob. Verification
     ''' requires this column to be NULL.
     ''' </summary>
-    Private Shared Sub InsertSharedAttachment(connection As SqlConnection, transaction As SqlTransaction, outboxId As Long, mediaBlobId As Long, attachment As VelratoWhatsAppOutboxAttachment, hash As String)
+    Private Shared Sub InsertSharedAttachment(connection As SqlConnection, transaction As SqlTransaction, outboxId As Long, mediaBlobId As Long, attachment As SilaWhatsAppOutboxAttachment, hash As String)
         Using command As New SqlCommand("INSERT dbo.TblWhatsAppOutboxAttachment(OutboxId,MediaBlobId,AttachmentKind,SafeFileName,MimeType,SizeBytes,Sha256,TemporaryBytes) VALUES(@Outbox,@Blob,@Kind,@Name,@Mime,@Size,@Hash,NULL)", connection, transaction)
             command.Parameters.Add("@Outbox", SqlDbType.BigInt).Value = outboxId
             command.Parameters.Add("@Blob", SqlDbType.BigInt).Value = mediaBlobId
@@ -771,7 +771,7 @@ Public NotInheritable Class VelratoWhatsAppCampaignRepository
                 updated = Convert.ToInt32(command.ExecuteScalar(), CultureInfo.InvariantCulture)
             End Using
             If updated = 1 Then
-                VelratoWhatsAppQueueRepository.AppendEvent(connection, transaction, row.OutboxId, VelratoWhatsAppJobStatus.Pending, VelratoWhatsAppJobStatus.Cancelled, row.AttemptNo, "WA_BATCH_CANCELLED", Nothing, row.DeviceFingerprint, row.UserId)
+                SilaWhatsAppQueueRepository.AppendEvent(connection, transaction, row.OutboxId, VelratoWhatsAppJobStatus.Pending, VelratoWhatsAppJobStatus.Cancelled, row.AttemptNo, "WA_BATCH_CANCELLED", Nothing, row.DeviceFingerprint, row.UserId)
                 ' Extends this row's attachment retention to at least now plus 7 days and
                 ' never shortens it. Example: a NULL or 2-day value becomes 7 days, and a
                 ' 10-day value stays. Each blob this row uses is then raised to the latest
@@ -789,7 +789,7 @@ Public NotInheritable Class VelratoWhatsAppCampaignRepository
     ''' or match the attachment kind ignoring case, and the attachment's own casing is stored.
     ''' Example: "IMAGE" with kind "Image" stores "Image".
     ''' </summary>
-    Private Shared Function NormalizeMessageKind(value As String, attachment As VelratoWhatsAppOutboxAttachment) As String
+    Private Shared Function NormalizeMessageKind(value As String, attachment As SilaWhatsAppOutboxAttachment) As String
         Dim normalized = If(value, String.Empty).Trim()
         If attachment Is Nothing Then
             If normalized.Length = 0 OrElse String.Equals(normalized, "Text", StringComparison.OrdinalIgnoreCase) Then Return "Text"
@@ -834,10 +834,10 @@ Public NotInheritable Class VelratoWhatsAppCampaignRepository
     End Function
 
     Private NotInheritable Class PreparedRequest
-        Public Property Request As VelratoWhatsAppEnqueueRequest
+        Public Property Request As SilaWhatsAppEnqueueRequest
         Public Property RecipientE164 As String
         Public Property RequestId As Guid
-        Public Property Attachment As VelratoWhatsAppOutboxAttachment
+        Public Property Attachment As SilaWhatsAppOutboxAttachment
         Public Property AttachmentHash As String
         Public Property MessageKind As String
     End Class

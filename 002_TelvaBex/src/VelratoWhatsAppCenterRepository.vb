@@ -25,16 +25,16 @@ Friend NotInheritable Class VelratoWhatsAppCenterRepository
         _connectionString = connectionString
     End Sub
 
-    Public Function ReadDevice(deviceFingerprint As String) As VelratoWhatsAppCenterDeviceState
+    Public Function ReadDevice(deviceFingerprint As String) As SilaWhatsAppCenterDeviceState
         Using connection = OpenConnection()
             Using command As New SqlCommand("SELECT TOP(1) DeviceConfigId,DeviceMode,DispatcherFingerprint,OriginalFingerprint,SessionId,ConnectedNumber,SessionStatus,PendingRemoteCleanupSessionId,PendingLocalCleanupSessionId,IsEnabled,CreatedByUser,UpdatedByUser,CreatedAtUtc,RowVersion FROM dbo.TblWhatsAppDeviceConfig WHERE DeviceFingerprint=@Device", connection)
                 command.Parameters.Add("@Device", SqlDbType.NVarChar, 200).Value = deviceFingerprint
                 Using reader = command.ExecuteReader()
                     ' A missing device returns a default state. Exists is set only when a row is
                     ' found.
-                    If Not reader.Read() Then Return New VelratoWhatsAppCenterDeviceState()
+                    If Not reader.Read() Then Return New SilaWhatsAppCenterDeviceState()
                     ' Ordinals follow the SELECT list above, so reorder both together.
-                    Return New VelratoWhatsAppCenterDeviceState With {
+                    Return New SilaWhatsAppCenterDeviceState With {
                         .DeviceConfigId = reader.GetInt64(0), .DeviceFingerprint = deviceFingerprint, .Exists = True,
                         .Mode = CType(reader.GetInt32(1), VelratoWhatsAppDeviceMode), .DispatcherFingerprint = Value(reader, 2),
                         .OriginalFingerprint = Value(reader, 3), .SessionId = Value(reader, 4), .ConnectedNumber = Value(reader, 5),
@@ -50,15 +50,15 @@ Friend NotInheritable Class VelratoWhatsAppCenterRepository
         End Using
     End Function
 
-    Public Function ReadAccountPhone(accountId As Long) As VelratoWhatsAppAccountPhone
+    Public Function ReadAccountPhone(accountId As Long) As SilaWhatsAppAccountPhone
         Using connection = OpenConnection()
             Using command As New SqlCommand("SELECT TOP (1) ContCode, MobileNo, TreeName" & vbCrLf & "FROM dbo.TblTree" & vbCrLf & "WHERE TreeID = @TreeID", connection)
                 command.Parameters.Add("@TreeID", SqlDbType.BigInt).Value = accountId
                 Using reader = command.ExecuteReader()
                     ' An unknown account returns an empty object. NULL columns become empty
                     ' strings, and all values are trimmed.
-                    If Not reader.Read() Then Return New VelratoWhatsAppAccountPhone()
-                    Return New VelratoWhatsAppAccountPhone With {
+                    If Not reader.Read() Then Return New SilaWhatsAppAccountPhone()
+                    Return New SilaWhatsAppAccountPhone With {
                         .AccountDisplayName = If(Value(reader, 2), String.Empty).Trim(),
                         .CountryCode = If(Value(reader, 0), String.Empty).Trim(),
                         .MobileNo = If(Value(reader, 1), String.Empty).Trim()

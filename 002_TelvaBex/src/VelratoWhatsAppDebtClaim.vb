@@ -9,8 +9,8 @@ Imports System.Text
 ''' Result of one Prepare call. Eligible and Excluded keep the order of the preview rows.
 ''' </summary>
 Public NotInheritable Class VelratoWhatsAppDebtPreparation
-    Public Property Eligible As New List(Of VelratoWhatsAppDebtClaimOutcome)
-    Public Property Excluded As New List(Of VelratoWhatsAppDebtClaimOutcome)
+    Public Property Eligible As New List(Of SilaWhatsAppDebtClaimOutcome)
+    Public Property Excluded As New List(Of SilaWhatsAppDebtClaimOutcome)
 
     ''' <summary>
     ''' Lazy and recomputed on each enumeration, so it reflects later changes to Eligible. Every
@@ -71,17 +71,17 @@ Public NotInheritable Class VelratoWhatsAppDebtClaimService
     Private Sub New()
     End Sub
 
-    Public Shared Function Prepare(rows As IEnumerable(Of VelratoWhatsAppDebtClaimInput),
+    Public Shared Function Prepare(rows As IEnumerable(Of SilaWhatsAppDebtClaimInput),
                                    consentReader As Func(Of String, String)) As VelratoWhatsAppDebtPreparation
         Return Prepare(CreatePreview(rows))
     End Function
 
-    Public Shared Function Prepare(rows As IEnumerable(Of VelratoWhatsAppDebtClaimInput),
+    Public Shared Function Prepare(rows As IEnumerable(Of SilaWhatsAppDebtClaimInput),
                                    consentReader As Func(Of String, Long, String)) As VelratoWhatsAppDebtPreparation
         Return Prepare(CreatePreview(rows))
     End Function
 
-    Public Shared Function Prepare(rows As IEnumerable(Of VelratoWhatsAppDebtClaimInput)) As VelratoWhatsAppDebtPreparation
+    Public Shared Function Prepare(rows As IEnumerable(Of SilaWhatsAppDebtClaimInput)) As VelratoWhatsAppDebtPreparation
         Return Prepare(CreatePreview(rows))
     End Function
 
@@ -89,11 +89,11 @@ Public NotInheritable Class VelratoWhatsAppDebtClaimService
     ''' Null input gives an empty preview. Each call gets a fresh CommandId, so request ids from
     ''' two previews of the same rows never match.
     ''' </summary>
-    Public Shared Function CreatePreview(rows As IEnumerable(Of VelratoWhatsAppDebtClaimInput)) As VelratoWhatsAppDebtPreview
+    Public Shared Function CreatePreview(rows As IEnumerable(Of SilaWhatsAppDebtClaimInput)) As VelratoWhatsAppDebtPreview
         Dim normalized As New List(Of VelratoWhatsAppDebtPreviewRow)
         Dim durableIds As New Dictionary(Of String, Integer)(StringComparer.Ordinal)
         Dim rowSequence = 0
-        For Each row In If(rows, Enumerable.Empty(Of VelratoWhatsAppDebtClaimInput)())
+        For Each row In If(rows, Enumerable.Empty(Of SilaWhatsAppDebtClaimInput)())
             ' A null row still uses up a sequence number, so the rows after it keep their
             ' position-based ids.
             If row Is Nothing Then
@@ -173,11 +173,11 @@ Public NotInheritable Class VelratoWhatsAppDebtClaimService
 
     Private Shared Function ToOutcome(row As VelratoWhatsAppDebtPreviewRow,
                                      previewCommandId As Guid,
-                                     outcome As String) As VelratoWhatsAppDebtClaimOutcome
+                                     outcome As String) As SilaWhatsAppDebtClaimOutcome
         ' Rows with a duplicated identity get Guid.Empty, because their DurableId does not
         ' identify a single row.
         Dim requestId = If(row.DuplicateIdentity, Guid.Empty, DeriveDebtRequestId(previewCommandId, row.DurableId))
-        Return New VelratoWhatsAppDebtClaimOutcome With {
+        Return New SilaWhatsAppDebtClaimOutcome With {
             .DurableId = row.DurableId,
             .Name = row.Name,
             .RecipientE164 = row.RecipientE164,

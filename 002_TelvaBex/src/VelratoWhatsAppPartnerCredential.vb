@@ -88,8 +88,8 @@ End Class
 ''' credential.
 ''' </summary>
 Friend NotInheritable Class VelratoWhatsAppBuiltInAccountTokenSource
-    Implements IVelratoWhatsAppAccountTokenSource
-    Implements IVelratoWhatsAppAccountScopeSource
+    Implements ISilaWhatsAppAccountTokenSource
+    Implements ISilaWhatsAppAccountScopeSource
 
     Private ReadOnly _tokenAccessor As Func(Of String)
 
@@ -106,7 +106,7 @@ Friend NotInheritable Class VelratoWhatsAppBuiltInAccountTokenSource
     ''' The accessor runs on every call, so the token is never cached. An unavailable token throws
     ''' with the same code that StatusFromValue reports. A usable token is returned trimmed.
     ''' </summary>
-    Public Function GetAccountToken() As String Implements IVelratoWhatsAppAccountTokenSource.GetAccountToken
+    Public Function GetAccountToken() As String Implements ISilaWhatsAppAccountTokenSource.GetAccountToken
         Dim token As String = _tokenAccessor.Invoke()
         If VelratoWhatsAppPartnerCredential.IsUnavailable(token) Then
             Throw New InvalidOperationException("WA_ACCOUNT_CREDENTIAL_UNAVAILABLE")
@@ -115,7 +115,7 @@ Friend NotInheritable Class VelratoWhatsAppBuiltInAccountTokenSource
         Return token.Trim()
     End Function
 
-    Public Function GetAccountScope() As String Implements IVelratoWhatsAppAccountScopeSource.GetAccountScope
+    Public Function GetAccountScope() As String Implements ISilaWhatsAppAccountScopeSource.GetAccountScope
         Return VelratoWhatsAppPartnerCredential.ReadAccountScope()
     End Function
 End Class

@@ -12,19 +12,19 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     ''' </summary>
     Private Const SessionKeyMissingMessage As String =
         "انقطع ربط واتساب بهذا الجهاز؛ سيبقى الطلب في الطابور. افتح «إدارة الجلسة» واضغط «ربط جلسة موجودة»."
-    Private ReadOnly _store As IVelratoWhatsAppQueueStore
-    Private ReadOnly _provider As IVelratoWhatsAppProvider
+    Private ReadOnly _store As ISilaWhatsAppQueueStore
+    Private ReadOnly _provider As ISilaWhatsAppProvider
     Private ReadOnly _entitled As Func(Of Boolean)
-    Private ReadOnly _clock As IVelratoWhatsAppClock
-    Private ReadOnly _random As IVelratoWhatsAppRandom
-    Private ReadOnly _delay As IVelratoWhatsAppDelay
-    Private ReadOnly _sessionKeyResolver As IVelratoWhatsAppSessionApiKeyResolver
-    Private ReadOnly _heartbeatScheduler As IVelratoWhatsAppHeartbeatScheduler
-    Private ReadOnly _authorizationMonitor As IVelratoWhatsAppAuthorizationMonitor
+    Private ReadOnly _clock As ISilaWhatsAppClock
+    Private ReadOnly _random As ISilaWhatsAppRandom
+    Private ReadOnly _delay As ISilaWhatsAppDelay
+    Private ReadOnly _sessionKeyResolver As ISilaWhatsAppSessionApiKeyResolver
+    Private ReadOnly _heartbeatScheduler As ISilaWhatsAppHeartbeatScheduler
+    Private ReadOnly _authorizationMonitor As ISilaWhatsAppAuthorizationMonitor
     Private ReadOnly _runtimeOwnerKey As String
     Private Shared ReadOnly ProcessMaintenanceOwnerKey As String =
         Environment.MachineName & "|" & Process.GetCurrentProcess().Id.ToString()
-    Private ReadOnly _recoveryGate As IVelratoWhatsAppSessionRecoveryGate
+    Private ReadOnly _recoveryGate As ISilaWhatsAppSessionRecoveryGate
     Private ReadOnly _requireConnectedSession As Boolean
     ''' <summary>
     ''' Fixed delay, independent of the attempt count.
@@ -32,17 +32,17 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     Private Shared ReadOnly CredentialRetryDelay As TimeSpan = TimeSpan.FromMinutes(5)
     Private ReadOnly _resourceAuthorization As VelratoWhatsAppResourceAuthorization
 
-    Friend Sub New(store As IVelratoWhatsAppQueueStore,
-                   provider As IVelratoWhatsAppProvider,
+    Friend Sub New(store As ISilaWhatsAppQueueStore,
+                   provider As ISilaWhatsAppProvider,
                    entitled As Func(Of Boolean),
-                   clock As IVelratoWhatsAppClock,
-                   random As IVelratoWhatsAppRandom,
-                   delay As IVelratoWhatsAppDelay,
-                   Optional sessionKeyResolver As IVelratoWhatsAppSessionApiKeyResolver = Nothing,
-                   Optional heartbeatScheduler As IVelratoWhatsAppHeartbeatScheduler = Nothing,
-                   Optional authorizationMonitor As IVelratoWhatsAppAuthorizationMonitor = Nothing,
+                   clock As ISilaWhatsAppClock,
+                   random As ISilaWhatsAppRandom,
+                   delay As ISilaWhatsAppDelay,
+                   Optional sessionKeyResolver As ISilaWhatsAppSessionApiKeyResolver = Nothing,
+                   Optional heartbeatScheduler As ISilaWhatsAppHeartbeatScheduler = Nothing,
+                   Optional authorizationMonitor As ISilaWhatsAppAuthorizationMonitor = Nothing,
                    Optional runtimeOwnerKey As String = Nothing,
-                   Optional recoveryGate As IVelratoWhatsAppSessionRecoveryGate = Nothing,
+                   Optional recoveryGate As ISilaWhatsAppSessionRecoveryGate = Nothing,
                    Optional requireConnectedSession As Boolean = False,
                    Optional resourceAuthorization As VelratoWhatsAppResourceAuthorization = Nothing)
         If store Is Nothing Then Throw New ArgumentNullException(NameOf(store))
@@ -69,18 +69,18 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
         _resourceAuthorization = resourceAuthorization
     End Sub
 
-    Public Sub New(store As IVelratoWhatsAppQueueStore,
-                   provider As IVelratoWhatsAppProvider,
-                   authorizationPolicy As IVelratoWhatsAppRuntimeAuthorizationPolicy,
+    Public Sub New(store As ISilaWhatsAppQueueStore,
+                   provider As ISilaWhatsAppProvider,
+                   authorizationPolicy As ISilaWhatsAppRuntimeAuthorizationPolicy,
                    authenticatedUserId As Long?,
-                   clock As IVelratoWhatsAppClock,
-                   random As IVelratoWhatsAppRandom,
-                   delay As IVelratoWhatsAppDelay,
-                   Optional sessionKeyResolver As IVelratoWhatsAppSessionApiKeyResolver = Nothing,
-                   Optional heartbeatScheduler As IVelratoWhatsAppHeartbeatScheduler = Nothing,
-                   Optional authorizationMonitor As IVelratoWhatsAppAuthorizationMonitor = Nothing,
+                   clock As ISilaWhatsAppClock,
+                   random As ISilaWhatsAppRandom,
+                   delay As ISilaWhatsAppDelay,
+                   Optional sessionKeyResolver As ISilaWhatsAppSessionApiKeyResolver = Nothing,
+                   Optional heartbeatScheduler As ISilaWhatsAppHeartbeatScheduler = Nothing,
+                   Optional authorizationMonitor As ISilaWhatsAppAuthorizationMonitor = Nothing,
                    Optional runtimeOwnerKey As String = Nothing,
-                   Optional recoveryGate As IVelratoWhatsAppSessionRecoveryGate = Nothing,
+                   Optional recoveryGate As ISilaWhatsAppSessionRecoveryGate = Nothing,
                    Optional requireConnectedSession As Boolean = False,
                    Optional resourceAuthorization As VelratoWhatsAppResourceAuthorization = Nothing)
         Me.New(store, provider, CreateAuthorizationCheck(authorizationPolicy, authenticatedUserId),
@@ -89,7 +89,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     End Sub
 
     Private Shared Function CreateAuthorizationCheck(
-        authorizationPolicy As IVelratoWhatsAppRuntimeAuthorizationPolicy,
+        authorizationPolicy As ISilaWhatsAppRuntimeAuthorizationPolicy,
         authenticatedUserId As Long?) As Func(Of Boolean)
         If authorizationPolicy Is Nothing Then Throw New ArgumentNullException(NameOf(authorizationPolicy))
         ' The policy is asked on every call, so a revoked permission takes effect at the next
@@ -102,9 +102,9 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     ''' and used as given. Otherwise the repository's key is used, else one key per process, for
     ''' example "WS01|4120" for machine WS01 with process id 4120.
     ''' </summary>
-    Private Shared Function ResolveMaintenanceOwnerKey(store As IVelratoWhatsAppQueueStore, requestedOwnerKey As String) As String
+    Private Shared Function ResolveMaintenanceOwnerKey(store As ISilaWhatsAppQueueStore, requestedOwnerKey As String) As String
         If Not String.IsNullOrWhiteSpace(requestedOwnerKey) Then Return requestedOwnerKey.Trim()
-        Dim repository = TryCast(store, VelratoWhatsAppQueueRepository)
+        Dim repository = TryCast(store, SilaWhatsAppQueueRepository)
         Return If(repository IsNot Nothing, repository.MaintenanceOwnerKey, ProcessMaintenanceOwnerKey)
     End Function
 
@@ -117,7 +117,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     ''' <summary>
     ''' Unknown is never written, and neither is anything when the store is not a status sink.
     ''' </summary>
-    Private Sub RecordStatus(device As VelratoWhatsAppDeviceConfiguration,
+    Private Sub RecordStatus(device As SilaWhatsAppDeviceConfiguration,
                              status As VelratoWhatsAppSessionStatus)
         Dim sink = TryCast(_store, IVelratoWhatsAppSessionStatusSink)
         If sink Is Nothing OrElse device Is Nothing OrElse status = VelratoWhatsAppSessionStatus.Unknown Then Return
@@ -146,7 +146,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     ''' the first failure wins. The computed hash is lowercase hex without dashes (BitConverter's
     ''' "AB-CD" becomes "abcd"). It is compared, ignoring case, with the trimmed stored value.
     ''' </summary>
-    Private Shared Function AttachmentDiagnostic(attachment As VelratoWhatsAppOutboxAttachment) As String
+    Private Shared Function AttachmentDiagnostic(attachment As SilaWhatsAppOutboxAttachment) As String
         If attachment Is Nothing Then Return "WA_ATTACHMENT_MISSING"
         If Not String.IsNullOrWhiteSpace(attachment.ValidationDiagnosticCode) Then Return attachment.ValidationDiagnosticCode
         Dim metadataDiagnostic As String = VelratoWhatsAppAttachmentPolicy.ValidateMetadata(attachment)
@@ -195,7 +195,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     ''' cancellation request. This runs again at claim, before the upload, after the upload and just
     ''' before Sending, because either can change while the job waits.
     ''' </summary>
-    Private Function CancelBeforeDispatch(job As VelratoWhatsAppOutboxJob, currentStatus As VelratoWhatsAppJobStatus) As Boolean
+    Private Function CancelBeforeDispatch(job As SilaWhatsAppOutboxJob, currentStatus As VelratoWhatsAppJobStatus) As Boolean
         Dim dispatchGate = TryCast(_store, IVelratoWhatsAppSourceDispatchGate)
         If dispatchGate IsNot Nothing Then
             Dim sourceDispatchAllowed As Boolean = False
@@ -236,7 +236,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     ''' An upload reported as successful but without a URL has its own code. Otherwise the
     ''' provider's code is used, falling back to WA_UPLOAD_REJECTED.
     ''' </summary>
-    Private Shared Function UploadFailureDiagnostic(upload As VelratoWhatsAppMediaUploadResult) As String
+    Private Shared Function UploadFailureDiagnostic(upload As SilaWhatsAppMediaUploadResult) As String
         If upload Is Nothing Then Return "WA_UPLOAD_FAILED"
         If upload.Success AndAlso String.IsNullOrWhiteSpace(upload.PublicUrl) Then Return "WA_UPLOAD_URL_MISSING"
         If String.IsNullOrWhiteSpace(upload.DiagnosticCode) Then Return "WA_UPLOAD_REJECTED"
@@ -249,7 +249,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     ''' the batch policy or the attempt limit. Only after those does a batch that does not retry
     ''' definite failures fail the job, then exhausted attempts, then exponential backoff.
     ''' </summary>
-    Private Sub SchedulePreDispatchRetry(job As VelratoWhatsAppOutboxJob,
+    Private Sub SchedulePreDispatchRetry(job As SilaWhatsAppOutboxJob,
                                          currentStatus As VelratoWhatsAppJobStatus,
                                          diagnosticCode As String,
                                          retryAfter As TimeSpan?,
@@ -269,7 +269,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
                               diagnosticCode, rateLimitedNotBefore, Nothing, Nothing, userMessage)
             Return
         End If
-        Dim batchPolicy As VelratoWhatsAppBatchExecutionPolicy = _store.GetBatchExecutionPolicy(job.BatchId)
+        Dim batchPolicy As SilaWhatsAppBatchExecutionPolicy = _store.GetBatchExecutionPolicy(job.BatchId)
         If Not rateLimited AndAlso batchPolicy IsNot Nothing AndAlso
            batchPolicy.BatchId.HasValue AndAlso Not batchPolicy.RetryDefiniteFailures Then
             _store.Transition(job.OutboxId, currentStatus, job.LeaseToken,
@@ -302,9 +302,9 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     ''' normal range, for example PauseEveryCount 10 with AcceptedCount 20. This needs both pause
     ''' bounds, and AcceptedCount 0 never pauses. A longer Retry-After wins over the random pick.
     ''' </summary>
-    Private Function AcceptedDelay(policy As VelratoWhatsAppBatchExecutionPolicy,
+    Private Function AcceptedDelay(policy As SilaWhatsAppBatchExecutionPolicy,
                                    retryAfter As TimeSpan?) As TimeSpan
-        If policy Is Nothing Then policy = VelratoWhatsAppBatchExecutionPolicy.ForStandalone()
+        If policy Is Nothing Then policy = SilaWhatsAppBatchExecutionPolicy.ForStandalone()
         Dim minimumSeconds As Integer = Math.Max(0, policy.DelayMinSeconds)
         Dim maximumSeconds As Integer = Math.Max(minimumSeconds, policy.DelayMaxSeconds)
         If policy.PauseEveryCount.HasValue AndAlso policy.PauseEveryCount.Value > 0 AndAlso
@@ -460,7 +460,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
                 Return False
             End If
             If _requireConnectedSession Then
-                Dim connectionStatus As VelratoWhatsAppSessionStatusResult
+                Dim connectionStatus As SilaWhatsAppSessionStatusResult
                 Try
                     ' Placed inside the Try, so a stale resource operation returns the claim as a
                     ' status failure.
@@ -526,13 +526,13 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
                         (resourceOperation Is Nothing OrElse
                          resourceOperation.IsLocallyAuthorized(providerAuthorization))
                 End Function
-            Dim request As New VelratoWhatsAppSendRequest With {
+            Dim request As New SilaWhatsAppSendRequest With {
                 .Recipient = job.RecipientE164, .Text = job.Text, .RequestId = job.RequestId,
                 .DeviceFingerprint = device.DeviceFingerprint
             }
             Dim activeJobStatus As VelratoWhatsAppJobStatus = VelratoWhatsAppJobStatus.Claimed
-            Dim temporaryAttachment As VelratoWhatsAppOutboxAttachment = Nothing
-            Dim extendedMedia As IVelratoWhatsAppExtendedMediaProvider = Nothing
+            Dim temporaryAttachment As SilaWhatsAppOutboxAttachment = Nothing
+            Dim extendedMedia As ISilaWhatsAppExtendedMediaProvider = Nothing
             If RequiresAttachmentUpload(job.MessageKind) Then
                 If CancelBeforeDispatch(job, VelratoWhatsAppJobStatus.Claimed) Then Return False
                 ' If the store refuses Claimed → Uploading, nothing else is written for this job.
@@ -559,7 +559,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
                                       attachmentDiagnosticCode, Nothing, Nothing, Nothing, "AttachmentInvalid")
                     Return False
                 End If
-                Dim upload As VelratoWhatsAppMediaUploadResult
+                Dim upload As SilaWhatsAppMediaUploadResult
                 Try
                     Dim uploadLeaseLost As Boolean = False
                     Using uploadCancellation = System.Threading.CancellationTokenSource.CreateLinkedTokenSource(cancellationToken)
@@ -586,7 +586,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
                                   markUploadLeaseLost, cancellationToken)
                             upload = Await _provider.UploadMediaAsync(
                                 sessionKey,
-                                New VelratoWhatsAppMediaUploadRequest With {
+                                New SilaWhatsAppMediaUploadRequest With {
                                     .Content = temporaryAttachment.TemporaryBytes,
                                     .FileName = temporaryAttachment.SafeFileName,
                                     .MimeType = temporaryAttachment.MimeType
@@ -633,7 +633,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
                 ' This capability is checked only after the upload, and a missing one is a final
                 ' failure.
                 If RequiresExtendedMediaCapability(temporaryAttachment.AttachmentKind) Then
-                    extendedMedia = TryCast(_provider, IVelratoWhatsAppExtendedMediaProvider)
+                    extendedMedia = TryCast(_provider, ISilaWhatsAppExtendedMediaProvider)
                     If extendedMedia Is Nothing Then
                         _store.Transition(job.OutboxId, activeJobStatus, job.LeaseToken,
                                           VelratoWhatsAppJobStatus.Failed, _clock.UtcNow(),
@@ -667,7 +667,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
             End If
             Dim sendLeaseLost As Boolean = False
             Dim sendStopRequested As Boolean = False
-            Dim result As VelratoWhatsAppSendResult
+            Dim result As SilaWhatsAppSendResult
             Try
                 Using sendCancellation = System.Threading.CancellationTokenSource.CreateLinkedTokenSource(cancellationToken)
                     Dim markLeaseLost As Action = Sub()
@@ -853,7 +853,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     ''' statuses and the sync gate admits the owner key. A missing key or a null status records
     ''' nothing.
     ''' </summary>
-    Private Async Function RefreshIdleSessionStatusAsync(device As VelratoWhatsAppDeviceConfiguration,
+    Private Async Function RefreshIdleSessionStatusAsync(device As SilaWhatsAppDeviceConfiguration,
                                                          cancellationToken As System.Threading.CancellationToken) As Task
         If Not _requireConnectedSession OrElse device Is Nothing OrElse
            String.IsNullOrWhiteSpace(device.SessionId) OrElse
@@ -866,12 +866,12 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
                 Nothing,
                 _sessionKeyResolver.GetSessionApiKey(device.SessionId))
             If String.IsNullOrWhiteSpace(sessionKey) Then Return
-            Dim status As VelratoWhatsAppSessionStatusResult =
+            Dim status As SilaWhatsAppSessionStatusResult =
                 Await _provider.GetSessionStatusAsync(sessionKey, cancellationToken).ConfigureAwait(False)
             RecordStatus(device, If(status Is Nothing, VelratoWhatsAppSessionStatus.Unknown, status.Status))
         Catch ex As VelratoWhatsAppProviderException When String.Equals(
               ex.DiagnosticCode, "WA_SESSION_NOT_FOUND", StringComparison.Ordinal) AndAlso
-              Not TypeOf _provider Is IVelratoWhatsAppCloudBrokerProvider
+              Not TypeOf _provider Is ISilaWhatsAppCloudBrokerProvider
             ' The configured session was not found by a local provider, so show it as disconnected.
             ' The cloud broker omits disconnected sessions from its list, so there the absence
             ' is not read as disconnected.

@@ -12,13 +12,13 @@ Public NotInheritable Class VelratoWhatsAppResourceAuthorization
     ''' </summary>
     Private Shared ReadOnly IdentityReadTimeout As TimeSpan = TimeSpan.FromSeconds(10)
     Private Shared ReadOnly IdentityPollInterval As TimeSpan = TimeSpan.FromSeconds(5)
-    Private ReadOnly _provider As IVelratoWhatsAppProvider
+    Private ReadOnly _provider As ISilaWhatsAppProvider
     Private ReadOnly _acquire As Func(Of String, String)
     Private ReadOnly _evaluate As Func(Of String, String)
     Private ReadOnly _beginOperation As Func(Of VelratoWhatsAppResourceAuthorization)
     Private ReadOnly _isCurrent As Func(Of Boolean)
 
-    Public Sub New(provider As IVelratoWhatsAppProvider, acquire As Func(Of String, String), evaluate As Func(Of String, String),
+    Public Sub New(provider As ISilaWhatsAppProvider, acquire As Func(Of String, String), evaluate As Func(Of String, String),
                    Optional beginOperation As Func(Of VelratoWhatsAppResourceAuthorization) = Nothing,
                    Optional isCurrent As Func(Of Boolean) = Nothing)
         ' acquire and evaluate are required; beginOperation and isCurrent may be Nothing.
@@ -207,7 +207,7 @@ Public NotInheritable Class VelratoWhatsAppResourceAuthorization
     End Function
 
     Private Async Function ReadPhoneOnceAsync(key As String, cancellationToken As CancellationToken) As Task(Of String)
-        Dim administration = TryCast(_provider, IVelratoWhatsAppSessionAdministrationProvider)
+        Dim administration = TryCast(_provider, ISilaWhatsAppSessionAdministrationProvider)
         ' The identity can only be read through the administration interface; without it, or
         ' without a key, the seat is refused.
         If administration Is Nothing OrElse String.IsNullOrWhiteSpace(key) Then

@@ -21,15 +21,15 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
     ''' Never throws: every failure comes back as a result with a diagnostic code and an Arabic
     ''' message. On success both are empty and Runtime is set.
     ''' </summary>
-    Public Shared Function TryCreate(Optional tokenSource As IVelratoWhatsAppAccountTokenSource = Nothing,
-                                     Optional provider As IVelratoWhatsAppProvider = Nothing) As VelratoWhatsAppRuntimeCreateResult
+    Public Shared Function TryCreate(Optional tokenSource As ISilaWhatsAppAccountTokenSource = Nothing,
+                                     Optional provider As ISilaWhatsAppProvider = Nothing) As SilaWhatsAppRuntimeCreateResult
         ' Starts at -1 so a failure before the user number is read gets the ordinary-user message;
         ' only user 0 gets detailed credential text.
         Dim authenticatedUser As Long = -1
         Try
             ' Branch databases stop here, before any licence, schema or storage work.
             If VelratoBranchMode.IsBranchDatabase Then
-                Return New VelratoWhatsAppRuntimeCreateResult With {
+                Return New SilaWhatsAppRuntimeCreateResult With {
                     .DiagnosticCode = "WA_BRANCH_SERVER",
                     .UserMessageArabic = "هذا الإجراء يعمل مع الاتصال بالشركة."
                 }
@@ -46,9 +46,9 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
                 ownerEntitled(),
                 currentBarPermission())
             If Not access.Allowed Then
-                Return New VelratoWhatsAppRuntimeCreateResult With {.DiagnosticCode = access.DiagnosticCode, .UserMessageArabic = access.UserMessageArabic}
+                Return New SilaWhatsAppRuntimeCreateResult With {.DiagnosticCode = access.DiagnosticCode, .UserMessageArabic = access.UserMessageArabic}
             End If
-            Dim resolvedTokenSource As IVelratoWhatsAppAccountTokenSource = If(tokenSource, New VelratoWhatsAppBuiltInAccountTokenSource())
+            Dim resolvedTokenSource As ISilaWhatsAppAccountTokenSource = If(tokenSource, New VelratoWhatsAppBuiltInAccountTokenSource())
             ' The shared broker is used only when the caller supplies neither a provider nor a
             ' token source. Its readiness is then judged by the relay transport, not by an account
             ' token.
@@ -83,11 +83,11 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
                                                                    Nothing)
             ' The user number is read again on every check, and ownerEntitled compares it with the
             ' user captured here. A user switch after creation therefore fails authorization.
-            Dim queueAuthorization As New VelratoWhatsAppAuthenticatedAuthorizationPolicy(
+            Dim queueAuthorization As New SilaWhatsAppAuthenticatedAuthorizationPolicy(
                 Function() VelratoWorkspaceAuthorizationService.CurrentUserNumber(),
                 ownerEntitled,
                 Function() VelratoWhatsAppAccessPolicy.HasCurrentBarPermission(authenticatedUser))
-            Dim queueRepository = New VelratoWhatsAppQueueRepository(connectionString, queueAuthorization) With {
+            Dim queueRepository = New SilaWhatsAppQueueRepository(connectionString, queueAuthorization) With {
                 .AccountPhoneSaveAllowed = Function(userId) VelratoWhatsAppAccessPolicy.HasCurrentAccountEditPermission(userId)
             }
             queueRepository.AiSourceDispatchGuard = AddressOf VelratoAiDocumentSender.CanDispatchSource
@@ -97,10 +97,10 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
                                                      If Not GlobalVariables.FormAccess("علاقات العملاء", False) Then
                                                          Throw New UnauthorizedAccessException("ترخيص علاقات العملاء غير متاح")
                                                      End If
-                                                     VelratoCrmService.GuardWhatsAppEnqueue(c, t, request)
+                                                     SilaCrmService.GuardWhatsAppEnqueue(c, t, request)
                                                  End Sub
             queueRepository.SourceDispatchGuard = Function(c, requestId) GlobalVariables.FormAccess("علاقات العملاء", False) AndAlso
-                                                VelratoCrmService.AllowWhatsAppDispatch(c, requestId)
+                                                SilaCrmService.AllowWhatsAppDispatch(c, requestId)
             ' A new archive store is built for every call, bound to the creator passed in and to
             ' the archive form access check.
             queueRepository.ArchiveSharingGuard = Sub(c, tx, identity, creator)
@@ -115,7 +115,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
                                                           End Sub)
                                                       center.AuthorizeSharing(c, tx, identity)
                                                   End Sub
-            Dim selectedProvider As IVelratoWhatsAppProvider
+            Dim selectedProvider As ISilaWhatsAppProvider
             Dim resourceAuthorization As VelratoWhatsAppResourceAuthorization
             ' Order matters: an explicit provider wins, then the shared broker, then the
             ' account-token path with Wasender wrapped by the MicroVision provider on the same
@@ -130,14 +130,14 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
                     sessionKeyStore,
                     BrokerCooldownPath(deviceFingerprint))
             Else
-                Dim wasender As IVelratoWhatsAppProvider = New VelratoWasenderWhatsAppProvider(SharedHttpClient,
+                Dim wasender As ISilaWhatsAppProvider = New SilaWasenderWhatsAppProvider(SharedHttpClient,
                                                                 resolvedTokenSource,
                                                                 Nothing)
                 selectedProvider = New VelratoCalbeRoProvider(resolvedTokenSource, wasender)
             End If
             ' This is Nothing on the legacy licence route.
             resourceAuthorization = CreateResourceAuthorization(selectedProvider, selectedLicense, ownerEntitled)
-            Dim runtime = New VelratoWhatsAppCenterRuntime(connectionString,
+            Dim runtime = New SilaWhatsAppCenterRuntime(connectionString,
                                                         authenticatedUser, databaseIdentity,
                                                         deviceFingerprint, selectedProvider,
                                                         sessionKeyStore,
@@ -152,10 +152,10 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
                 End Try
                 runtime.BeginBackgroundPendingDeletionRepair()
             End If
-            Return New VelratoWhatsAppRuntimeCreateResult With {.Runtime = runtime, .DiagnosticCode = String.Empty, .UserMessageArabic = String.Empty, .PartnerCredentialConfigured = credentialConfigured}
+            Return New SilaWhatsAppRuntimeCreateResult With {.Runtime = runtime, .DiagnosticCode = String.Empty, .UserMessageArabic = String.Empty, .PartnerCredentialConfigured = credentialConfigured}
         Catch ex As Exception
             Dim code = SafeDiagnosticCode(ex)
-            Return New VelratoWhatsAppRuntimeCreateResult With {.DiagnosticCode = code, .UserMessageArabic = RuntimeInitializationMessage(code, authenticatedUser)}
+            Return New SilaWhatsAppRuntimeCreateResult With {.DiagnosticCode = code, .UserMessageArabic = RuntimeInitializationMessage(code, authenticatedUser)}
         End Try
     End Function
 
@@ -174,7 +174,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
                End Function
     End Function
 
-    Friend Shared Function CreateResourceAuthorization(provider As IVelratoWhatsAppProvider,
+    Friend Shared Function CreateResourceAuthorization(provider As ISilaWhatsAppProvider,
                                                        selection As VelratoLicenseWork,
                                                        entitlement As Func(Of Boolean)) As VelratoWhatsAppResourceAuthorization
         ' Legacy licences get no per-phone resource authorization.
@@ -267,7 +267,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
 
     ''' <summary>True only when the token source returns a non-empty account
     ''' token.</summary>
-    Friend Shared Function IsPartnerCredentialConfigured(tokenSource As IVelratoWhatsAppAccountTokenSource) As Boolean
+    Friend Shared Function IsPartnerCredentialConfigured(tokenSource As ISilaWhatsAppAccountTokenSource) As Boolean
         If tokenSource Is Nothing Then Return False
 
         ' A token source that throws counts as not configured.

@@ -7,16 +7,16 @@ Imports System.Security.Principal
 Imports Microsoft.Win32.SafeHandles
 
 Public NotInheritable Class VelratoWhatsAppRestrictiveFileSecurityPolicy
-    Implements IVelratoWhatsAppFileSecurityPolicy, IVelratoWhatsAppHandleFileSecurityPolicy, IVelratoWhatsAppHandleDirectorySecurityPolicy
+    Implements ISilaWhatsAppFileSecurityPolicy, ISilaWhatsAppHandleFileSecurityPolicy, ISilaWhatsAppHandleDirectorySecurityPolicy
 
-    Private Sub IVelratoWhatsAppHandleDirectorySecurityPolicy_Apply(handle As SafeFileHandle) Implements IVelratoWhatsAppHandleDirectorySecurityPolicy.Apply
+    Private Sub IVelratoWhatsAppHandleDirectorySecurityPolicy_Apply(handle As SafeFileHandle) Implements ISilaWhatsAppHandleDirectorySecurityPolicy.Apply
         ' Every member that writes or builds a descriptor checks ServiceMayNotCreateDirectory
         ' first. The Verify members skip it because they change nothing.
         If VelratoWhatsAppSessionKeyStore.ServiceMayNotCreateDirectory() Then Throw New UnauthorizedAccessException()
         VelratoWhatsAppNativeHandleSecurity.Apply(handle, BuildDirectorySecurity().GetSecurityDescriptorBinaryForm())
     End Sub
 
-    Private Sub IVelratoWhatsAppHandleDirectorySecurityPolicy_Verify(handle As SafeFileHandle) Implements IVelratoWhatsAppHandleDirectorySecurityPolicy.Verify
+    Private Sub IVelratoWhatsAppHandleDirectorySecurityPolicy_Verify(handle As SafeFileHandle) Implements ISilaWhatsAppHandleDirectorySecurityPolicy.Verify
         Using current = WindowsIdentity.GetCurrent()
             If current Is Nothing OrElse current.User Is Nothing Then Throw New UnauthorizedAccessException()
             Dim security = New DirectorySecurity()
@@ -28,17 +28,17 @@ Public NotInheritable Class VelratoWhatsAppRestrictiveFileSecurityPolicy
         End Using
     End Sub
 
-    Private Function IVelratoWhatsAppHandleDirectorySecurityPolicy_CreateDirectorySecurityDescriptor() As Byte() Implements IVelratoWhatsAppHandleDirectorySecurityPolicy.CreateDirectorySecurityDescriptor
+    Private Function IVelratoWhatsAppHandleDirectorySecurityPolicy_CreateDirectorySecurityDescriptor() As Byte() Implements ISilaWhatsAppHandleDirectorySecurityPolicy.CreateDirectorySecurityDescriptor
         If VelratoWhatsAppSessionKeyStore.ServiceMayNotCreateDirectory() Then Throw New UnauthorizedAccessException()
         Return BuildDirectorySecurity().GetSecurityDescriptorBinaryForm()
     End Function
 
-    Private Function IVelratoWhatsAppHandleDirectorySecurityPolicy_CreateSharedDirectorySecurityDescriptor() As Byte() Implements IVelratoWhatsAppHandleDirectorySecurityPolicy.CreateSharedDirectorySecurityDescriptor
+    Private Function IVelratoWhatsAppHandleDirectorySecurityPolicy_CreateSharedDirectorySecurityDescriptor() As Byte() Implements ISilaWhatsAppHandleDirectorySecurityPolicy.CreateSharedDirectorySecurityDescriptor
         If VelratoWhatsAppSessionKeyStore.ServiceMayNotCreateDirectory() Then Throw New UnauthorizedAccessException()
         Return BuildDirectorySecurity().GetSecurityDescriptorBinaryForm()
     End Function
 
-    Private Function IVelratoWhatsAppHandleDirectorySecurityPolicy_CreateFileSecurityDescriptor() As Byte() Implements IVelratoWhatsAppHandleDirectorySecurityPolicy.CreateFileSecurityDescriptor
+    Private Function IVelratoWhatsAppHandleDirectorySecurityPolicy_CreateFileSecurityDescriptor() As Byte() Implements ISilaWhatsAppHandleDirectorySecurityPolicy.CreateFileSecurityDescriptor
         If VelratoWhatsAppSessionKeyStore.ServiceMayNotCreateDirectory() Then Throw New UnauthorizedAccessException()
         Return BuildFileSecurity().GetSecurityDescriptorBinaryForm()
     End Function
@@ -47,7 +47,7 @@ Public NotInheritable Class VelratoWhatsAppRestrictiveFileSecurityPolicy
     ''' This builds the same two-rule list as BuildFileSecurity and applies it through the already
     ''' open stream.
     ''' </summary>
-    Private Sub IVelratoWhatsAppHandleFileSecurityPolicy_Apply(stream As FileStream) Implements IVelratoWhatsAppHandleFileSecurityPolicy.Apply
+    Private Sub IVelratoWhatsAppHandleFileSecurityPolicy_Apply(stream As FileStream) Implements ISilaWhatsAppHandleFileSecurityPolicy.Apply
         If VelratoWhatsAppSessionKeyStore.ServiceMayNotCreateDirectory() Then Throw New UnauthorizedAccessException()
         Using current = WindowsIdentity.GetCurrent()
             If current Is Nothing OrElse current.User Is Nothing Then Throw New UnauthorizedAccessException()
@@ -61,7 +61,7 @@ Public NotInheritable Class VelratoWhatsAppRestrictiveFileSecurityPolicy
         End Using
     End Sub
 
-    Private Sub IVelratoWhatsAppHandleFileSecurityPolicy_Verify(stream As FileStream) Implements IVelratoWhatsAppHandleFileSecurityPolicy.Verify
+    Private Sub IVelratoWhatsAppHandleFileSecurityPolicy_Verify(stream As FileStream) Implements ISilaWhatsAppHandleFileSecurityPolicy.Verify
         Using current = WindowsIdentity.GetCurrent()
             If current Is Nothing OrElse current.User Is Nothing Then Throw New UnauthorizedAccessException()
             Dim security = stream.GetAccessControl()
@@ -147,14 +147,14 @@ Public NotInheritable Class VelratoWhatsAppRestrictiveFileSecurityPolicy
         guard.AssertSafe(pathValue)
     End Sub
 
-    Public Sub PrepareDirectory(pathValue As String) Implements IVelratoWhatsAppFileSecurityPolicy.PrepareDirectory
+    Public Sub PrepareDirectory(pathValue As String) Implements ISilaWhatsAppFileSecurityPolicy.PrepareDirectory
         GuardIntrinsic(pathValue)
         Dim validator As New VelratoWhatsAppWindowsProtectedHandleValidator()
         Using handle = VelratoWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(pathValue, True, 1UI)
             validator.ValidateDirectory(handle, pathValue, pathValue)
             ' The descriptor goes through the handle that was just validated, so it reaches the
             ' directory that passed the check.
-            DirectCast(Me, IVelratoWhatsAppHandleDirectorySecurityPolicy).Apply(handle)
+            DirectCast(Me, ISilaWhatsAppHandleDirectorySecurityPolicy).Apply(handle)
             ' The same handle is validated again after the change, so the directory must still
             ' pass once its list has been rewritten.
             validator.ValidateDirectory(handle, pathValue, pathValue)
@@ -164,20 +164,20 @@ Public NotInheritable Class VelratoWhatsAppRestrictiveFileSecurityPolicy
         GuardIntrinsic(pathValue)
     End Sub
 
-    Public Sub VerifyDirectory(pathValue As String) Implements IVelratoWhatsAppFileSecurityPolicy.VerifyDirectory
+    Public Sub VerifyDirectory(pathValue As String) Implements ISilaWhatsAppFileSecurityPolicy.VerifyDirectory
         GuardIntrinsic(pathValue)
         Dim validator As New VelratoWhatsAppWindowsProtectedHandleValidator()
         ' The directory is opened without the create option here, because verification only reads
         ' the list.
         Using handle = VelratoWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(pathValue, False, 1UI)
             validator.ValidateDirectory(handle, pathValue, pathValue)
-            DirectCast(Me, IVelratoWhatsAppHandleDirectorySecurityPolicy).Verify(handle)
+            DirectCast(Me, ISilaWhatsAppHandleDirectorySecurityPolicy).Verify(handle)
             validator.ValidateDirectory(handle, pathValue, pathValue)
         End Using
         GuardIntrinsic(pathValue)
     End Sub
 
-    Public Sub Apply(pathValue As String) Implements IVelratoWhatsAppFileSecurityPolicy.Apply
+    Public Sub Apply(pathValue As String) Implements ISilaWhatsAppFileSecurityPolicy.Apply
         If VelratoWhatsAppSessionKeyStore.ServiceMayNotCreateDirectory() Then Throw New UnauthorizedAccessException()
         GuardIntrinsic(pathValue)
         Using current = System.Security.Principal.WindowsIdentity.GetCurrent()
@@ -190,7 +190,7 @@ Public NotInheritable Class VelratoWhatsAppRestrictiveFileSecurityPolicy
         GuardIntrinsic(pathValue)
     End Sub
 
-    Public Sub Verify(pathValue As String) Implements IVelratoWhatsAppFileSecurityPolicy.Verify
+    Public Sub Verify(pathValue As String) Implements ISilaWhatsAppFileSecurityPolicy.Verify
         GuardIntrinsic(pathValue)
         Using current = System.Security.Principal.WindowsIdentity.GetCurrent()
             If current Is Nothing OrElse current.User Is Nothing Then Throw New System.UnauthorizedAccessException("Current Windows identity is unavailable for session-key verification.")
@@ -245,15 +245,15 @@ Friend NotInheritable Class VelratoWhatsAppNativeHandleSecurity
 End Class
 
 Public NotInheritable Class VelratoWhatsAppDpapiSecretProtector
-    Implements IVelratoWhatsAppSecretProtector
+    Implements ISilaWhatsAppSecretProtector
 
-    Public Function Protect(data() As Byte, entropy() As Byte) As Byte() Implements IVelratoWhatsAppSecretProtector.Protect
+    Public Function Protect(data() As Byte, entropy() As Byte) As Byte() Implements ISilaWhatsAppSecretProtector.Protect
         If data Is Nothing Then Throw New ArgumentNullException(NameOf(data))
         ' LocalMachine scope ties the ciphertext to this machine rather than to one user profile.
         ' Unprotect must use the same scope and the same entropy to succeed.
         Return ProtectedData.Protect(data, entropy, DataProtectionScope.LocalMachine)
     End Function
-    Public Function Unprotect(data() As Byte, entropy() As Byte) As Byte() Implements IVelratoWhatsAppSecretProtector.Unprotect
+    Public Function Unprotect(data() As Byte, entropy() As Byte) As Byte() Implements ISilaWhatsAppSecretProtector.Unprotect
         If data Is Nothing Then Throw New ArgumentNullException(NameOf(data))
         Return ProtectedData.Unprotect(data, entropy, DataProtectionScope.LocalMachine)
     End Function

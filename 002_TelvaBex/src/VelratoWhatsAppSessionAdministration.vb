@@ -21,29 +21,29 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     End Sub
 
     Private ReadOnly _authenticatedUser As Long
-    Private ReadOnly _authorization As VelratoWhatsAppAuthenticatedAuthorizationPolicy
-    Private ReadOnly _provider As IVelratoWhatsAppProvider
+    Private ReadOnly _authorization As SilaWhatsAppAuthenticatedAuthorizationPolicy
+    Private ReadOnly _provider As ISilaWhatsAppProvider
     Private ReadOnly _keyStore As VelratoWhatsAppSessionKeyStore
-    Private ReadOnly _stateReader As Func(Of VelratoWhatsAppCenterDeviceState)
+    Private ReadOnly _stateReader As Func(Of SilaWhatsAppCenterDeviceState)
     Private ReadOnly _metadataWriter As Action(Of VelratoWhatsAppSessionDetails, Byte())
-    Private ReadOnly _coordinator As IVelratoWhatsAppAdministrationOperationCoordinator
-    Private ReadOnly _quiescence As IVelratoWhatsAppWorkerQuiescenceController
-    Private ReadOnly _workerFence As IVelratoWhatsAppWorkerFence
-    Private ReadOnly _recoveryFence As IVelratoWhatsAppWorkerFence
-    Private ReadOnly _deletionStore As IVelratoWhatsAppPreparedDeletionStore
+    Private ReadOnly _coordinator As ISilaWhatsAppAdministrationOperationCoordinator
+    Private ReadOnly _quiescence As ISilaWhatsAppWorkerQuiescenceController
+    Private ReadOnly _workerFence As ISilaWhatsAppWorkerFence
+    Private ReadOnly _recoveryFence As ISilaWhatsAppWorkerFence
+    Private ReadOnly _deletionStore As ISilaWhatsAppPreparedDeletionStore
     Private ReadOnly _resourceAuthorization As VelratoWhatsAppResourceAuthorization
 
     Friend Sub New(ByVal authenticatedUser As Long,
-                   ByVal authorization As VelratoWhatsAppAuthenticatedAuthorizationPolicy,
-                   ByVal provider As IVelratoWhatsAppProvider,
+                   ByVal authorization As SilaWhatsAppAuthenticatedAuthorizationPolicy,
+                   ByVal provider As ISilaWhatsAppProvider,
                    ByVal keyStore As VelratoWhatsAppSessionKeyStore,
-                   ByVal stateReader As Func(Of VelratoWhatsAppCenterDeviceState),
+                   ByVal stateReader As Func(Of SilaWhatsAppCenterDeviceState),
                    ByVal metadataWriter As Action(Of VelratoWhatsAppSessionDetails, Byte()),
-                   ByVal coordinator As IVelratoWhatsAppAdministrationOperationCoordinator,
-                   ByVal quiescence As IVelratoWhatsAppWorkerQuiescenceController,
-                   ByVal workerFence As IVelratoWhatsAppWorkerFence,
-                   Optional ByVal deletionStore As IVelratoWhatsAppPreparedDeletionStore = Nothing,
-                   Optional ByVal recoveryFence As IVelratoWhatsAppWorkerFence = Nothing,
+                   ByVal coordinator As ISilaWhatsAppAdministrationOperationCoordinator,
+                   ByVal quiescence As ISilaWhatsAppWorkerQuiescenceController,
+                   ByVal workerFence As ISilaWhatsAppWorkerFence,
+                   Optional ByVal deletionStore As ISilaWhatsAppPreparedDeletionStore = Nothing,
+                   Optional ByVal recoveryFence As ISilaWhatsAppWorkerFence = Nothing,
                    Optional ByVal resourceAuthorization As VelratoWhatsAppResourceAuthorization = Nothing)
         ' Only deletionStore, recoveryFence and resourceAuthorization may be omitted. Without
         ' deletionStore every deletion path throws WA_SESSION_DELETE_RECOVERY_UNAVAILABLE.
@@ -80,7 +80,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     ''' <summary>
     ''' Unlike RequireNormalState, this allows a device with no session, so a first link can pass.
     ''' </summary>
-    Private Function RequireLinkState(ByVal expectedUser As Long) As VelratoWhatsAppCenterDeviceState
+    Private Function RequireLinkState(ByVal expectedUser As Long) As SilaWhatsAppCenterDeviceState
         RequireAdministrator(expectedUser)
         Dim state = _stateReader()
         If state Is Nothing OrElse Not state.Exists Then
@@ -117,7 +117,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     ''' matches a preview "abc", and a Nothing stored id matches a Nothing preview id. Any
     ''' difference means the preview was built against another binding.
     ''' </summary>
-    Private Shared Sub RequireSameLinkTarget(ByVal state As VelratoWhatsAppCenterDeviceState,
+    Private Shared Sub RequireSameLinkTarget(ByVal state As SilaWhatsAppCenterDeviceState,
                                              ByVal preview As VelratoWhatsAppSessionLinkPreview)
         If Not String.Equals((If(state.SessionId, String.Empty)).Trim(), If(preview.CurrentSessionId, String.Empty), StringComparison.Ordinal) Then
             Throw New InvalidOperationException("WA_ADMIN_STATE_CHANGED")
@@ -265,7 +265,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
         End Using
     End Function
 
-    Friend Function GetRecoveryStatus(ByVal expectedUser As Long) As VelratoWhatsAppSessionRecoveryStatus
+    Friend Function GetRecoveryStatus(ByVal expectedUser As Long) As SilaWhatsAppSessionRecoveryStatus
         Using _coordinator.AcquireAsync(CancellationToken.None).GetAwaiter().GetResult()
             RequireAdministrator(expectedUser)
             Return _keyStore.GetAnyRecoveryStatus()
@@ -276,7 +276,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     ''' With nothing pending, this only checks the administrator and reports the status. Otherwise
     ''' the pending session must still be bound to this device.
     ''' </summary>
-    Friend Function RecoverLocal(ByVal expectedUser As Long) As VelratoWhatsAppSessionRecoveryStatus
+    Friend Function RecoverLocal(ByVal expectedUser As Long) As SilaWhatsAppSessionRecoveryStatus
         Using _coordinator.AcquireAsync(CancellationToken.None).GetAwaiter().GetResult()
             Dim sessionId = _keyStore.PendingRecoverySessionForAdministration()
             If String.IsNullOrWhiteSpace(sessionId) Then
@@ -306,7 +306,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     ''' it, meaning only a recovery record remains. Any other state means the device has moved on.
     ''' </summary>
     Private Function RequireRecoveryBinding(ByVal expectedUser As Long,
-                                            ByVal sessionId As String) As VelratoWhatsAppCenterDeviceState
+                                            ByVal sessionId As String) As SilaWhatsAppCenterDeviceState
         RequireAdministrator(expectedUser)
         Dim state = _stateReader()
         If state Is Nothing OrElse Not state.Exists Then Throw New InvalidOperationException("WA_DEVICE_STATE_MISSING")
@@ -391,7 +391,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     ''' Requires a bound, enabled dispatcher-mode device with no pending cleanup and no pending key
     ''' recovery. A storage failure while reading the recovery status propagates.
     ''' </summary>
-    Private Function RequireNormalState(ByVal expectedUser As Long) As VelratoWhatsAppCenterDeviceState
+    Private Function RequireNormalState(ByVal expectedUser As Long) As SilaWhatsAppCenterDeviceState
         If expectedUser <> _authenticatedUser OrElse Not _authorization.CanAdminMutate(expectedUser) Then
             Throw New InvalidOperationException("WA_ADMIN_MUTATION_UNAUTHORIZED")
         End If
@@ -422,7 +422,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     ''' The key store is checked for any recovery record before the device state is read. Any
     ''' leftover recovery blocks unbound operations.
     ''' </summary>
-    Private Function RequireUnboundState(ByVal expectedUser As Long) As VelratoWhatsAppCenterDeviceState
+    Private Function RequireUnboundState(ByVal expectedUser As Long) As SilaWhatsAppCenterDeviceState
         RequireAdministrator(expectedUser)
         If _keyStore.HasAnyRecovery() Then Throw New VelratoWhatsAppSessionRecoveryRequiredException()
         Dim state = _stateReader()
@@ -441,8 +441,8 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     ''' SameSecurityState also compares SessionId and the pending ids, so both states must still be
     ''' unbound in the same way.
     ''' </summary>
-    Private Shared Sub RequireSameUnboundSecurityBinding(ByVal before As VelratoWhatsAppCenterDeviceState,
-                                                         ByVal after As VelratoWhatsAppCenterDeviceState)
+    Private Shared Sub RequireSameUnboundSecurityBinding(ByVal before As SilaWhatsAppCenterDeviceState,
+                                                         ByVal after As SilaWhatsAppCenterDeviceState)
         If Not SameSecurityState(before, after) Then Throw New InvalidOperationException("WA_ADMIN_STATE_CHANGED")
     End Sub
 
@@ -473,7 +473,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     ''' the same one.
     ''' </summary>
     Private Function RequirePreparedNormalState(ByVal expectedUser As Long,
-                                                ByVal sessionId As String) As VelratoWhatsAppCenterDeviceState
+                                                ByVal sessionId As String) As SilaWhatsAppCenterDeviceState
         Dim state = RequireNormalStateAllowingPrepared(expectedUser)
         If Not String.Equals(state.SessionId, sessionId, StringComparison.Ordinal) Then
             Throw New InvalidOperationException("WA_SESSION_BINDING_CHANGED")
@@ -484,7 +484,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
         Return state
     End Function
 
-    Private Function RequireNormalStateAllowingPrepared(ByVal expectedUser As Long) As VelratoWhatsAppCenterDeviceState
+    Private Function RequireNormalStateAllowingPrepared(ByVal expectedUser As Long) As SilaWhatsAppCenterDeviceState
         If expectedUser <> _authenticatedUser OrElse Not _authorization.CanAdminMutate(expectedUser) Then
             Throw New InvalidOperationException("WA_ADMIN_MUTATION_UNAUTHORIZED")
         End If
@@ -504,7 +504,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     ''' Requires no bound session. An empty pending state is returned as is. If both pending ids are
     ''' set, they must name the same session.
     ''' </summary>
-    Private Function RequireCleanupState(ByVal expectedUser As Long) As VelratoWhatsAppCenterDeviceState
+    Private Function RequireCleanupState(ByVal expectedUser As Long) As SilaWhatsAppCenterDeviceState
         RequireAdministrator(expectedUser)
         Dim state = _stateReader()
         If state Is Nothing OrElse Not state.Exists Then Throw New InvalidOperationException("WA_DEVICE_STATE_MISSING")
@@ -535,8 +535,8 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     ''' A changed session id raises WA_SESSION_BINDING_CHANGED. Any other security-relevant change
     ''' raises WA_ADMIN_STATE_CHANGED.
     ''' </summary>
-    Private Shared Sub RequireSameSecurityBinding(ByVal before As VelratoWhatsAppCenterDeviceState,
-                                                  ByVal after As VelratoWhatsAppCenterDeviceState)
+    Private Shared Sub RequireSameSecurityBinding(ByVal before As SilaWhatsAppCenterDeviceState,
+                                                  ByVal after As SilaWhatsAppCenterDeviceState)
         If before Is Nothing OrElse after Is Nothing OrElse
            Not String.Equals(before.SessionId, after.SessionId, StringComparison.Ordinal) Then
             Throw New InvalidOperationException("WA_SESSION_BINDING_CHANGED")
@@ -551,8 +551,8 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     ''' count as a security change. That is what lets the metadata and link retries go ahead.
     ''' Nullable.Equals treats two Nothing values as equal.
     ''' </summary>
-    Private Shared Function SameSecurityState(ByVal before As VelratoWhatsAppCenterDeviceState,
-                                              ByVal after As VelratoWhatsAppCenterDeviceState) As Boolean
+    Private Shared Function SameSecurityState(ByVal before As SilaWhatsAppCenterDeviceState,
+                                              ByVal after As SilaWhatsAppCenterDeviceState) As Boolean
         Return before IsNot Nothing AndAlso after IsNot Nothing AndAlso
                before.Exists = after.Exists AndAlso
                before.DeviceConfigId = after.DeviceConfigId AndAlso
@@ -579,8 +579,8 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     ''' second failure propagates.
     ''' </summary>
     Private Sub WriteMetadataWithSemanticCas(ByVal details As VelratoWhatsAppSessionDetails,
-                                             ByVal baseline As VelratoWhatsAppCenterDeviceState,
-                                             ByVal authoritative As VelratoWhatsAppCenterDeviceState,
+                                             ByVal baseline As SilaWhatsAppCenterDeviceState,
+                                             ByVal authoritative As SilaWhatsAppCenterDeviceState,
                                              ByVal expectedUser As Long)
         Try
             Dim hook = TestBeforeMetadataWrite
@@ -598,7 +598,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     Private Function LoadSessionKey(ByVal sessionId As String) As String
         Return VelratoWhatsAppSessionCredentialSource.LoadForDispatch(
             _keyStore,
-            TryCast(_provider, IVelratoWhatsAppRoutingCredentialProvider),
+            TryCast(_provider, ISilaWhatsAppRoutingCredentialProvider),
             sessionId)
     End Function
 
@@ -627,7 +627,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
         If Not VelratoWhatsAppSessionReference.TryParse(pastedText, reference) Then
             Throw New InvalidOperationException("WA_SESSION_LINK_REFERENCE_INVALID")
         End If
-        Dim adoption = RequireCapability(Of IVelratoWhatsAppSessionAdoptionProvider)()
+        Dim adoption = RequireCapability(Of ISilaWhatsAppSessionAdoptionProvider)()
         Using operationLock = Await _coordinator.AcquireAsync(cancellationToken).ConfigureAwait(False)
             Dim state = RequireLinkState(expectedUser)
             ' A pasted reference without an API key may only re-link the session already bound
@@ -664,7 +664,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
             Throw New ArgumentNullException(NameOf(preview))
         End If
         If _SessionLinker Is Nothing Then Throw New InvalidOperationException("WA_PROVIDER_CAPABILITY_UNAVAILABLE")
-        Dim routingProvider = TryCast(_provider, IVelratoWhatsAppRoutingCredentialProvider)
+        Dim routingProvider = TryCast(_provider, ISilaWhatsAppRoutingCredentialProvider)
         If routingProvider Is Nothing Then Throw New InvalidOperationException("WA_PROVIDER_CAPABILITY_UNAVAILABLE")
         ' The resource scope starts before the lock is taken and is checked again after each
         ' await.
@@ -800,15 +800,15 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     ''' request object cannot be reused afterwards.
     ''' </summary>
     Friend Async Function UpdateAsync(ByVal expectedUser As Long,
-                                      ByVal request As VelratoWhatsAppSessionUpdateRequest,
-                                      ByVal cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionAdministrationSummary)
+                                      ByVal request As SilaWhatsAppSessionUpdateRequest,
+                                      ByVal cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionAdministrationSummary)
         Dim resourceScope = If(_resourceAuthorization Is Nothing, Nothing, _resourceAuthorization.BeginOperation())
         If request Is Nothing Then Throw New ArgumentNullException(NameOf(request))
         Dim details As VelratoWhatsAppSessionDetails = Nothing
         Try
             Using operationLock = Await _coordinator.AcquireAsync(cancellationToken).ConfigureAwait(False)
                 If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
-                Dim provider = RequireCapability(Of IVelratoWhatsAppSessionAdministrationProvider)()
+                Dim provider = RequireCapability(Of ISilaWhatsAppSessionAdministrationProvider)()
                 Dim expected = RequireNormalState(expectedUser)
                 If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
                 details = Await provider.UpdateSessionAsync(expected.SessionId, request, cancellationToken).ConfigureAwait(False)
@@ -819,7 +819,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
                 End If
                 Dim currentState = RequireNormalState(expectedUser)
                 RequireSameSecurityBinding(expected, currentState)
-                Dim summary As New VelratoWhatsAppSessionAdministrationSummary() With {
+                Dim summary As New SilaWhatsAppSessionAdministrationSummary() With {
                     .SessionId = details.SessionId,
                     .Status = details.Status,
                     .PhoneNumber = details.PhoneNumber
@@ -839,7 +839,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     ''' </summary>
     Friend Async Function ConnectAsync(ByVal expectedUser As Long,
                                        ByVal providedSessionId As String,
-                                       ByVal cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionConnectionResult)
+                                       ByVal cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionConnectionResult)
         Dim resourceScope = If(_resourceAuthorization Is Nothing, Nothing, _resourceAuthorization.BeginOperation())
         Using operationLock = Await _coordinator.AcquireAsync(cancellationToken).ConfigureAwait(False)
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
@@ -938,7 +938,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
             If qrTimeout IsNot Nothing Then Throw qrTimeout
             If cancelledBeforeQr IsNot Nothing Then Throw cancelledBeforeQr
             cancellationToken.ThrowIfCancellationRequested()
-            Return New VelratoWhatsAppSessionConnectionResult() With {
+            Return New SilaWhatsAppSessionConnectionResult() With {
                 .Status = effectiveStatus,
                 .QrPayload = qrPayload
             }
@@ -951,7 +951,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     ''' </summary>
     Friend Async Function RefreshStatusAsync(ByVal expectedUser As Long,
                                              ByVal providedSessionId As String,
-                                             ByVal cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionStatusResult)
+                                             ByVal cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionStatusResult)
         Dim resourceScope = If(_resourceAuthorization Is Nothing, Nothing, _resourceAuthorization.BeginOperation())
         Using operationLock = Await _coordinator.AcquireAsync(cancellationToken).ConfigureAwait(False)
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
@@ -1007,7 +1007,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
 
     Friend Async Function DisconnectAsync(ByVal expectedUser As Long,
                                           ByVal providedSessionId As String,
-                                          ByVal cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionStatusResult)
+                                          ByVal cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionStatusResult)
         Dim resourceScope = If(_resourceAuthorization Is Nothing, Nothing, _resourceAuthorization.BeginOperation())
         Using operationLock = Await _coordinator.AcquireAsync(cancellationToken).ConfigureAwait(False)
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
@@ -1044,13 +1044,13 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
         If _deletionStore Is Nothing Then Throw New InvalidOperationException("WA_SESSION_DELETE_RECOVERY_UNAVAILABLE")
         ' Brokered providers must report administration as available before the lock is taken or
         ' any state is changed.
-        Dim brokeredDeletion = TryCast(_provider, IVelratoWhatsAppCloudBrokerProvider)
+        Dim brokeredDeletion = TryCast(_provider, ISilaWhatsAppCloudBrokerProvider)
         If brokeredDeletion IsNot Nothing AndAlso Not brokeredDeletion.AdministrationAvailable Then
             Throw New InvalidOperationException("WA_BROKER_NOT_AVAILABLE")
         End If
         Using operationLock = Await _coordinator.AcquireAsync(cancellationToken).ConfigureAwait(False)
             Dim reservation As IVelratoWhatsAppWorkerQuiescenceReservation = Nothing
-            Dim expected As VelratoWhatsAppCenterDeviceState = Nothing
+            Dim expected As SilaWhatsAppCenterDeviceState = Nothing
             Dim sessionId As String = Nothing
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
             Dim configuration = RequireNormalState(expectedUser)
@@ -1115,7 +1115,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
         Dim resourceScope = If(_resourceAuthorization Is Nothing, Nothing, _resourceAuthorization.BeginOperation())
         Using operationLock = Await _coordinator.AcquireAsync(cancellationToken).ConfigureAwait(False)
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
-            Dim provider = RequireCapability(Of IVelratoWhatsAppSessionAdministrationProvider)()
+            Dim provider = RequireCapability(Of ISilaWhatsAppSessionAdministrationProvider)()
             Dim expected = RequireNormalState(expectedUser)
             ' The stored status must be Connected; no status is written after the restart.
             If expected.SessionStatus <> VelratoWhatsAppSessionStatus.Connected Then
@@ -1129,11 +1129,11 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     End Function
 
     Friend Async Function GetUserInfoAsync(ByVal expectedUser As Long,
-                                           ByVal cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionUserInfo)
+                                           ByVal cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionUserInfo)
         Dim resourceScope = If(_resourceAuthorization Is Nothing, Nothing, _resourceAuthorization.BeginOperation())
         Using operationLock = Await _coordinator.AcquireAsync(cancellationToken).ConfigureAwait(False)
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
-            Dim provider = RequireCapability(Of IVelratoWhatsAppSessionAdministrationProvider)()
+            Dim provider = RequireCapability(Of ISilaWhatsAppSessionAdministrationProvider)()
             Dim expected = RequireNormalState(expectedUser)
             Dim apiKey = Await LoadSessionKeyAsync(expected.SessionId).ConfigureAwait(False)
             Try
@@ -1151,11 +1151,11 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
     Friend Async Function GetLogsAsync(ByVal expectedUser As Long,
                                        ByVal page As Integer,
                                        ByVal perPage As Integer,
-                                       ByVal cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppSessionLogPage)
+                                       ByVal cancellationToken As CancellationToken) As Task(Of SilaWhatsAppSessionLogPage)
         Dim resourceScope = If(_resourceAuthorization Is Nothing, Nothing, _resourceAuthorization.BeginOperation())
         Using operationLock = Await _coordinator.AcquireAsync(cancellationToken).ConfigureAwait(False)
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
-            Dim provider = RequireCapability(Of IVelratoWhatsAppSessionAdministrationProvider)()
+            Dim provider = RequireCapability(Of ISilaWhatsAppSessionAdministrationProvider)()
             Dim expected = RequireNormalState(expectedUser)
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
             Dim logs = Await provider.GetSessionLogsAsync(expected.SessionId, page, perPage, cancellationToken).ConfigureAwait(False)
@@ -1167,11 +1167,11 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
 
     Friend Async Function CheckPhoneAsync(ByVal expectedUser As Long,
                                           ByVal recipientE164 As String,
-                                          ByVal cancellationToken As CancellationToken) As Task(Of VelratoWhatsAppPhoneVerificationResult)
+                                          ByVal cancellationToken As CancellationToken) As Task(Of SilaWhatsAppPhoneVerificationResult)
         Dim resourceScope = If(_resourceAuthorization Is Nothing, Nothing, _resourceAuthorization.BeginOperation())
         Using operationLock = Await _coordinator.AcquireAsync(cancellationToken).ConfigureAwait(False)
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
-            Dim provider = RequireCapability(Of IVelratoWhatsAppPhoneVerificationProvider)()
+            Dim provider = RequireCapability(Of ISilaWhatsAppPhoneVerificationProvider)()
             Dim expected = RequireNormalState(expectedUser)
             Dim apiKey = Await LoadSessionKeyAsync(expected.SessionId).ConfigureAwait(False)
             Try
@@ -1196,15 +1196,15 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
         Dim resourceScope = If(_resourceAuthorization Is Nothing, Nothing, _resourceAuthorization.BeginOperation())
         Using operationLock = Await _coordinator.AcquireAsync(cancellationToken).ConfigureAwait(False)
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
-            Dim provider = RequireCapability(Of IVelratoWhatsAppSessionAdministrationProvider)()
+            Dim provider = RequireCapability(Of ISilaWhatsAppSessionAdministrationProvider)()
             Dim expected = RequireNormalState(expectedUser)
             Dim reservation = Await _quiescence.SuspendAndDrainAsync(cancellationToken).ConfigureAwait(False)
             Dim resumeWorkers As Boolean
             Try
                 Dim candidate As String = Nothing
-                Dim commit As VelratoWhatsAppRotationCommitResult = Nothing
-                Dim current As VelratoWhatsAppCenterDeviceState = Nothing
-                Dim rotation As VelratoWhatsAppRotationReservation
+                Dim commit As SilaWhatsAppRotationCommitResult = Nothing
+                Dim current As SilaWhatsAppCenterDeviceState = Nothing
+                Dim rotation As SilaWhatsAppRotationReservation
                 expected = RequireNormalState(expectedUser)
                 Using workerFence = _workerFence.AcquireFence(expected.DeviceFingerprint, expected.SessionId)
                     If workerFence Is Nothing Then Throw New InvalidOperationException("WA_WORKER_FENCE_FAILED")
@@ -1256,13 +1256,13 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
         Dim resourceScope = If(_resourceAuthorization Is Nothing, Nothing, _resourceAuthorization.BeginOperation())
         Using operationLock = Await _coordinator.AcquireAsync(cancellationToken).ConfigureAwait(False)
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
-            Dim provider = RequireCapability(Of IVelratoWhatsAppSessionAdministrationProvider)()
+            Dim provider = RequireCapability(Of ISilaWhatsAppSessionAdministrationProvider)()
             Dim sessionId = RequirePreparedRecoveryBinding(expectedUser)
             Dim reservation = Await _quiescence.SuspendAndDrainAsync(cancellationToken).ConfigureAwait(False)
             Dim resumeWorkers As Boolean
             Try
-                Dim commit As VelratoWhatsAppRotationCommitResult = Nothing
-                Dim rotation As VelratoWhatsAppRotationReservation
+                Dim commit As SilaWhatsAppRotationCommitResult = Nothing
+                Dim rotation As SilaWhatsAppRotationReservation
                 RequireRecoveryBinding(expectedUser, sessionId)
                 ' CurrentDeviceFingerprint re-reads the state and throws if the fingerprint is
                 ' missing.

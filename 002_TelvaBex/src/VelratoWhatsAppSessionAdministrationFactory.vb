@@ -5,7 +5,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministrationFactory
     ''' <summary>
     ''' Builds the session administration for the current device.
     ''' </summary>
-    Friend Shared Function Create(authenticatedUser As Long, databaseIdentity As String, deviceFingerprint As String, authorization As VelratoWhatsAppAuthenticatedAuthorizationPolicy, provider As IVelratoWhatsAppProvider, keyStore As VelratoWhatsAppSessionKeyStore, centerRepository As VelratoWhatsAppCenterRepository, queueRepository As VelratoWhatsAppQueueRepository, quiescence As IVelratoWhatsAppWorkerQuiescenceController, Optional resourceAuthorization As VelratoWhatsAppResourceAuthorization = Nothing) As VelratoWhatsAppSessionAdministration
+    Friend Shared Function Create(authenticatedUser As Long, databaseIdentity As String, deviceFingerprint As String, authorization As SilaWhatsAppAuthenticatedAuthorizationPolicy, provider As ISilaWhatsAppProvider, keyStore As VelratoWhatsAppSessionKeyStore, centerRepository As VelratoWhatsAppCenterRepository, queueRepository As SilaWhatsAppQueueRepository, quiescence As ISilaWhatsAppWorkerQuiescenceController, Optional resourceAuthorization As VelratoWhatsAppResourceAuthorization = Nothing) As VelratoWhatsAppSessionAdministration
         ' Every delegate captures deviceFingerprint and authenticatedUser, so the administration
         ' can read, update or link only this device's row, and each write is recorded under the
         ' signed-in user.
@@ -33,16 +33,16 @@ End Class
 ''' Concrete local coordination only: process gate plus surviving database/PC authority lease.
 ''' </summary>
 Friend NotInheritable Class VelratoWhatsAppAdministrationOperationCoordinator
-    Implements IVelratoWhatsAppAdministrationOperationCoordinator
+    Implements ISilaWhatsAppAdministrationOperationCoordinator
 
     Private ReadOnly _directoryPath As String
     Private ReadOnly _authorityPath As String
-    Private ReadOnly _security As IVelratoWhatsAppFileSecurityPolicy
-    Private ReadOnly _pathGuard As IVelratoWhatsAppProtectedPathGuard
-    Private ReadOnly _handleValidator As IVelratoWhatsAppProtectedHandleValidator
+    Private ReadOnly _security As ISilaWhatsAppFileSecurityPolicy
+    Private ReadOnly _pathGuard As ISilaWhatsAppProtectedPathGuard
+    Private ReadOnly _handleValidator As ISilaWhatsAppProtectedHandleValidator
     Private ReadOnly _directoryAuthorityStore As VelratoWhatsAppSessionKeyStore
 
-    Friend Sub New(directoryPath As String, security As IVelratoWhatsAppFileSecurityPolicy, databaseIdentity As String, deviceFingerprint As String, Optional pathGuard As IVelratoWhatsAppProtectedPathGuard = Nothing, Optional handleValidator As IVelratoWhatsAppProtectedHandleValidator = Nothing)
+    Friend Sub New(directoryPath As String, security As ISilaWhatsAppFileSecurityPolicy, databaseIdentity As String, deviceFingerprint As String, Optional pathGuard As ISilaWhatsAppProtectedPathGuard = Nothing, Optional handleValidator As ISilaWhatsAppProtectedHandleValidator = Nothing)
         If String.IsNullOrWhiteSpace(directoryPath) Then Throw New ArgumentException("Protected administration directory is required.", NameOf(directoryPath))
         If security Is Nothing Then Throw New ArgumentNullException(NameOf(security))
         If String.IsNullOrWhiteSpace(databaseIdentity) OrElse String.IsNullOrWhiteSpace(deviceFingerprint) Then Throw New ArgumentException("Stable database and device identities are required.")
@@ -126,7 +126,7 @@ Friend NotInheritable Class VelratoWhatsAppAdministrationOperationCoordinator
         Try
             ' A handle-aware policy secures the opened handle itself. Other policies fall back to
             ' the path.
-            Dim handleSecurity = TryCast(_security, IVelratoWhatsAppHandleFileSecurityPolicy)
+            Dim handleSecurity = TryCast(_security, ISilaWhatsAppHandleFileSecurityPolicy)
             If handleSecurity IsNot Nothing Then
                 handleSecurity.Apply(stream)
                 handleSecurity.Verify(stream)
@@ -147,18 +147,18 @@ Friend NotInheritable Class VelratoWhatsAppAdministrationOperationCoordinator
     ''' Contention is retried briefly, but never unlinks,
     ''' recreates, or broadens the authority object.
     ''' </summary>
-    Public Async Function AcquireAsync(cancellationToken As Threading.CancellationToken) As Task(Of IDisposable) Implements IVelratoWhatsAppAdministrationOperationCoordinator.AcquireAsync
+    Public Async Function AcquireAsync(cancellationToken As Threading.CancellationToken) As Task(Of IDisposable) Implements ISilaWhatsAppAdministrationOperationCoordinator.AcquireAsync
         ' Measures the total time across all retries, not a single attempt.
         Dim started = Stopwatch.StartNew()
         Do
             cancellationToken.ThrowIfCancellationRequested()
-            Dim directoryAuthority As VelratoWhatsAppDirectoryHandleChain = Nothing
+            Dim directoryAuthority As SilaWhatsAppDirectoryHandleChain = Nothing
             Try
                 ' The directory authority is taken anew on every attempt and released on every
                 ' failure path. A lease is returned only while this authority is still held.
                 directoryAuthority = _directoryAuthorityStore.AcquireDirectoryAuthority(True, 1UI, True)
                 GuardPath(_authorityPath)
-                Dim handleSecurity = TryCast(_security, IVelratoWhatsAppHandleDirectorySecurityPolicy)
+                Dim handleSecurity = TryCast(_security, ISilaWhatsAppHandleDirectorySecurityPolicy)
                 Dim descriptor = If(handleSecurity Is Nothing, Nothing, handleSecurity.CreateFileSecurityDescriptor())
                 Dim created As Boolean
                 Dim stream = VelratoWhatsAppWindowsProtectedHandleValidator.OpenAuthority(_authorityPath, 0UI, descriptor, created)

@@ -15,7 +15,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionCredentialSource
     Private Shared ReadOnly HealedSync As New Object()
     Private Shared ReadOnly Healed As New Generic.Dictionary(Of String, String)(StringComparer.Ordinal)
 
-    Friend Shared Function LoadForDispatch(store As VelratoWhatsAppSessionKeyStore, routing As IVelratoWhatsAppRoutingCredentialProvider, sessionId As String) As String
+    Friend Shared Function LoadForDispatch(store As VelratoWhatsAppSessionKeyStore, routing As ISilaWhatsAppRoutingCredentialProvider, sessionId As String) As String
         If store Is Nothing Then Throw New ArgumentNullException(NameOf(store))
         Dim protectedKey As String = Nothing
         Try
@@ -71,8 +71,8 @@ Friend NotInheritable Class VelratoWhatsAppSessionCredentialSource
     ''' dispatch or sender units still holding an old in-memory copy can
     ''' reject it.
     ''' </summary>
-    Private Shared Function Observed(routing As IVelratoWhatsAppRoutingCredentialProvider, sessionId As String, key As String) As String
-        Dim observer = TryCast(routing, IVelratoWhatsAppSessionCredentialObserver)
+    Private Shared Function Observed(routing As ISilaWhatsAppRoutingCredentialProvider, sessionId As String, key As String) As String
+        Dim observer = TryCast(routing, ISilaWhatsAppSessionCredentialObserver)
         If observer IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(key) AndAlso Not String.IsNullOrWhiteSpace(sessionId) Then observer.CredentialLoaded(sessionId.Trim(), key)
         Return key
     End Function
@@ -120,17 +120,17 @@ End Class
 ''' replaces or clears the exact PC authority.
 ''' </summary>
 Friend NotInheritable Class VelratoWhatsAppKeyStoreCredentialSink
-    Implements IVelratoWhatsAppSessionCredentialSink
+    Implements ISilaWhatsAppSessionCredentialSink
 
     Private ReadOnly _store As VelratoWhatsAppSessionKeyStore
     Friend Sub New(store As VelratoWhatsAppSessionKeyStore)
         If store Is Nothing Then Throw New ArgumentNullException(NameOf(store))
         _store = store
     End Sub
-    Public Sub Replace(sessionId As String, key As String) Implements IVelratoWhatsAppSessionCredentialSink.Replace
+    Public Sub Replace(sessionId As String, key As String) Implements ISilaWhatsAppSessionCredentialSink.Replace
         VelratoWhatsAppSessionCredentialSource.Replace(_store, sessionId, key)
     End Sub
-    Public Sub Discard(sessionId As String) Implements IVelratoWhatsAppSessionCredentialSink.Discard
+    Public Sub Discard(sessionId As String) Implements ISilaWhatsAppSessionCredentialSink.Discard
         VelratoWhatsAppSessionCredentialSource.Discard(_store, sessionId)
     End Sub
 End Class

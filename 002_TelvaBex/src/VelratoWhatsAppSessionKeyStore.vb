@@ -15,13 +15,13 @@ Imports Newtonsoft.Json
 Public NotInheritable Class VelratoWhatsAppSessionKeyStore
     Private Const FileExtension As String = ".key"
     Private ReadOnly _directoryPath As String
-    Private ReadOnly _protector As IVelratoWhatsAppSecretProtector
+    Private ReadOnly _protector As ISilaWhatsAppSecretProtector
     Private ReadOnly _databaseIdentity As String
     Private ReadOnly _deviceFingerprint As String
     Private ReadOnly _entropy As Byte()
-    Private ReadOnly _fileSecurityPolicy As IVelratoWhatsAppFileSecurityPolicy
-    Private ReadOnly _pathGuard As IVelratoWhatsAppProtectedPathGuard
-    Private ReadOnly _handleValidator As IVelratoWhatsAppProtectedHandleValidator
+    Private ReadOnly _fileSecurityPolicy As ISilaWhatsAppFileSecurityPolicy
+    Private ReadOnly _pathGuard As ISilaWhatsAppProtectedPathGuard
+    Private ReadOnly _handleValidator As ISilaWhatsAppProtectedHandleValidator
 
     Friend Shared Property TestBoundaryFault As Action(Of String)
     Friend Shared Property TestDirectoryBoundary As Action(Of String)
@@ -38,31 +38,31 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
 
     Public Sub New(
         directoryPath As String,
-        protector As IVelratoWhatsAppSecretProtector,
+        protector As ISilaWhatsAppSecretProtector,
         companyDatabaseIdentity As String,
         deviceFingerprint As String,
-        Optional fileSecurityPolicy As IVelratoWhatsAppFileSecurityPolicy = Nothing)
+        Optional fileSecurityPolicy As ISilaWhatsAppFileSecurityPolicy = Nothing)
         Me.New(directoryPath, protector, companyDatabaseIdentity, deviceFingerprint, fileSecurityPolicy, New VelratoWhatsAppProtectedPathGuard(), New VelratoWhatsAppWindowsProtectedHandleValidator())
     End Sub
 
     Friend Sub New(
         directoryPath As String,
-        protector As IVelratoWhatsAppSecretProtector,
+        protector As ISilaWhatsAppSecretProtector,
         companyDatabaseIdentity As String,
         deviceFingerprint As String,
-        fileSecurityPolicy As IVelratoWhatsAppFileSecurityPolicy,
-        pathGuard As IVelratoWhatsAppProtectedPathGuard)
+        fileSecurityPolicy As ISilaWhatsAppFileSecurityPolicy,
+        pathGuard As ISilaWhatsAppProtectedPathGuard)
         Me.New(directoryPath, protector, companyDatabaseIdentity, deviceFingerprint, fileSecurityPolicy, pathGuard, New VelratoWhatsAppWindowsProtectedHandleValidator())
     End Sub
 
     Friend Sub New(
         directoryPath As String,
-        protector As IVelratoWhatsAppSecretProtector,
+        protector As ISilaWhatsAppSecretProtector,
         companyDatabaseIdentity As String,
         deviceFingerprint As String,
-        fileSecurityPolicy As IVelratoWhatsAppFileSecurityPolicy,
-        pathGuard As IVelratoWhatsAppProtectedPathGuard,
-        handleValidator As IVelratoWhatsAppProtectedHandleValidator)
+        fileSecurityPolicy As ISilaWhatsAppFileSecurityPolicy,
+        pathGuard As ISilaWhatsAppProtectedPathGuard,
+        handleValidator As ISilaWhatsAppProtectedHandleValidator)
         If String.IsNullOrWhiteSpace(directoryPath) Then
             Throw New ArgumentException("Session key directory is required.", "directoryPath")
         End If
@@ -256,12 +256,12 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
     ''' marker deleted. The marker file sits next to the key as "&lt;key&gt;.rotation". An existing
     ''' marker is never overwritten, so a second caller gets Acquired = False.
     ''' </summary>
-    Public Function TryBeginRotation(sessionId As String) As VelratoWhatsAppRotationReservation
+    Public Function TryBeginRotation(sessionId As String) As SilaWhatsAppRotationReservation
         Dim target = GetPath(sessionId)
         Using authority = AcquirePathAuthority(target)
             Dim rotation = GetRotationPath(target)
             If FileExistsSafe(rotation) Then
-                Return New VelratoWhatsAppRotationReservation() With {.Acquired = False}
+                Return New SilaWhatsAppRotationReservation() With {.Acquired = False}
             End If
             Dim currentKey = LoadCore(target, sessionId)
             ' A rotation cannot start without a stored key, because ExpectedOldKey is what later
@@ -281,21 +281,21 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             }
             WriteRotationCore(rotation, envelope)
             InjectBoundary("prepared-written")
-            Return New VelratoWhatsAppRotationReservation() With {
+            Return New SilaWhatsAppRotationReservation() With {
                 .Acquired = True,
                 .OperationId = operationId
             }
         End Using
     End Function
 
-    Friend Function TryOpenPreparedRotation(sessionId As String) As VelratoWhatsAppRotationReservation
+    Friend Function TryOpenPreparedRotation(sessionId As String) As SilaWhatsAppRotationReservation
         Dim target = GetPath(sessionId)
         Using authority = AcquirePathAuthority(target)
             Dim envelope = ReadRotationCore(GetRotationPath(target), sessionId)
             If envelope Is Nothing OrElse envelope.State <> VelratoWhatsAppSessionRecoveryState.Prepared Then
-                Return New VelratoWhatsAppRotationReservation() With {.Acquired = False}
+                Return New SilaWhatsAppRotationReservation() With {.Acquired = False}
             End If
-            Return New VelratoWhatsAppRotationReservation() With {
+            Return New SilaWhatsAppRotationReservation() With {
                 .Acquired = True,
                 .OperationId = envelope.OperationId
             }
@@ -332,10 +332,10 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
     ''' candidate, the earlier write is treated as done and only verified. Any other value leaves
     ''' recovery pending without touching the key.
     ''' </summary>
-    Public Function CommitCandidate(operationId As Guid) As VelratoWhatsAppRotationCommitResult
+    Public Function CommitCandidate(operationId As Guid) As SilaWhatsAppRotationCommitResult
         Dim sessionId = FindRotationSession(operationId)
         If String.IsNullOrWhiteSpace(sessionId) Then
-            Return New VelratoWhatsAppRotationCommitResult() With {.Committed = False, .RecoveryPending = True, .DiagnosticCode = "WA_SESSION_KEY_RECOVERY_REQUIRED"}
+            Return New SilaWhatsAppRotationCommitResult() With {.Committed = False, .RecoveryPending = True, .DiagnosticCode = "WA_SESSION_KEY_RECOVERY_REQUIRED"}
         End If
         Dim target = GetPath(sessionId)
         Using authority = AcquirePathAuthority(target)
@@ -344,7 +344,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             If envelope Is Nothing OrElse envelope.OperationId <> operationId OrElse
                envelope.State <> VelratoWhatsAppSessionRecoveryState.RemoteSucceededPendingCommit OrElse
                String.IsNullOrWhiteSpace(envelope.CandidateKey) Then
-                Return New VelratoWhatsAppRotationCommitResult() With {.Committed = False, .RecoveryPending = True, .DiagnosticCode = "WA_SESSION_KEY_RECOVERY_REQUIRED"}
+                Return New SilaWhatsAppRotationCommitResult() With {.Committed = False, .RecoveryPending = True, .DiagnosticCode = "WA_SESSION_KEY_RECOVERY_REQUIRED"}
             End If
             Dim currentKey = LoadCore(target, sessionId)
             Dim wroteCandidate As Boolean = False
@@ -352,7 +352,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 SaveCore(target, sessionId, envelope.CandidateKey)
                 wroteCandidate = True
             ElseIf Not String.Equals(currentKey, envelope.CandidateKey, StringComparison.Ordinal) Then
-                Return New VelratoWhatsAppRotationCommitResult() With {.Committed = False, .RecoveryPending = True, .DiagnosticCode = "WA_SESSION_KEY_RECOVERY_REQUIRED"}
+                Return New SilaWhatsAppRotationCommitResult() With {.Committed = False, .RecoveryPending = True, .DiagnosticCode = "WA_SESSION_KEY_RECOVERY_REQUIRED"}
             End If
             Try
                 Dim verifiedKey = LoadCore(target, sessionId)
@@ -379,11 +379,11 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             InjectBoundary("committed-written")
             DeleteSafe(rotation)
             InjectBoundary("marker-deleted")
-            Return New VelratoWhatsAppRotationCommitResult() With {.Committed = True, .RecoveryPending = False, .DiagnosticCode = String.Empty}
+            Return New SilaWhatsAppRotationCommitResult() With {.Committed = True, .RecoveryPending = False, .DiagnosticCode = String.Empty}
         End Using
     End Function
 
-    Public Function GetRecoveryStatus(sessionId As String) As VelratoWhatsAppSessionRecoveryStatus
+    Public Function GetRecoveryStatus(sessionId As String) As SilaWhatsAppSessionRecoveryStatus
         Dim target = GetPath(sessionId)
         Using authority = AcquirePathAuthority(target)
             Dim envelope = ReadRotationCore(GetRotationPath(target), sessionId)
@@ -397,7 +397,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
     ''' RemoteSucceededPendingCommit is rolled forward like CommitCandidate, and
     ''' CommittedPendingClear only deletes the marker once the primary reads back as the candidate.
     ''' </summary>
-    Public Function RecoverLocal(sessionId As String) As VelratoWhatsAppSessionRecoveryStatus
+    Public Function RecoverLocal(sessionId As String) As SilaWhatsAppSessionRecoveryStatus
         Dim target = GetPath(sessionId)
         Using authority = AcquirePathAuthority(target)
             Dim rotation = GetRotationPath(target)
@@ -444,7 +444,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
         Return GetFilesSafe("*.key.rotation").Length > 0
     End Function
 
-    Friend Function GetAnyRecoveryStatus() As VelratoWhatsAppSessionRecoveryStatus
+    Friend Function GetAnyRecoveryStatus() As SilaWhatsAppSessionRecoveryStatus
         Dim sessionId = FindSinglePendingRecoverySession()
         If String.IsNullOrWhiteSpace(sessionId) Then Return SafeRecoveryStatus(VelratoWhatsAppSessionRecoveryState.None)
         Return GetRecoveryStatus(sessionId)
@@ -509,7 +509,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
     Private Sub CreateEmptyProtectedTemporary(pathValue As String, payload As Byte())
         GuardPath(pathValue)
         Try
-            Dim directorySecurityPolicy = TryCast(_fileSecurityPolicy, IVelratoWhatsAppHandleDirectorySecurityPolicy)
+            Dim directorySecurityPolicy = TryCast(_fileSecurityPolicy, ISilaWhatsAppHandleDirectorySecurityPolicy)
             Dim descriptor = If(directorySecurityPolicy Is Nothing, Nothing, directorySecurityPolicy.CreateFileSecurityDescriptor())
             ' The file is created with its security descriptor. Handle validation, policy apply
             ' and verify all happen before any secret byte is written, and Flush(True) pushes the
@@ -603,7 +603,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
     ''' call LoadCore and SaveCore instead of Load and Save.
     ''' </summary>
     Private Function AcquirePathAuthority(pathValue As String) As IDisposable
-        Dim directoryChain As VelratoWhatsAppDirectoryHandleChain = Nothing
+        Dim directoryChain As SilaWhatsAppDirectoryHandleChain = Nothing
         Try
             directoryChain = AcquireProtectedDirectoryChain()
             GuardPath(pathValue)
@@ -617,7 +617,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
             Try
                 If directoryChain Is Nothing Then directoryChain = AcquireProtectedDirectoryChain()
                 GuardPath(authorityPath)
-                Dim directorySecurityPolicy = TryCast(_fileSecurityPolicy, IVelratoWhatsAppHandleDirectorySecurityPolicy)
+                Dim directorySecurityPolicy = TryCast(_fileSecurityPolicy, ISilaWhatsAppHandleDirectorySecurityPolicy)
                 Dim descriptor = If(directorySecurityPolicy Is Nothing, Nothing, directorySecurityPolicy.CreateFileSecurityDescriptor())
                 Dim created As Boolean
                 Dim stream = VelratoWhatsAppWindowsProtectedHandleValidator.OpenAuthority(authorityPath, 0UI, descriptor, created)
@@ -671,7 +671,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
     Private Function AcquireProtectedDirectoryChain(
         Optional createFinalDirectory As Boolean = True,
         Optional finalShareMode As UInteger = 1UI,
-        Optional enforceDirectorySecurity As Boolean = True) As VelratoWhatsAppDirectoryHandleChain
+        Optional enforceDirectorySecurity As Boolean = True) As SilaWhatsAppDirectoryHandleChain
         If createFinalDirectory AndAlso ServiceMayNotCreateDirectory() Then createFinalDirectory = False
         If ServiceMayNotCreateDirectory() Then enforceDirectorySecurity = False
         Dim [handles] As New List(Of Microsoft.Win32.SafeHandles.SafeFileHandle)()
@@ -700,7 +700,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 Try
                     handle = VelratoWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(
                         currentPath,
-                        isFinalDirectory AndAlso enforceDirectorySecurity AndAlso TypeOf _fileSecurityPolicy Is IVelratoWhatsAppHandleDirectorySecurityPolicy,
+                        isFinalDirectory AndAlso enforceDirectorySecurity AndAlso TypeOf _fileSecurityPolicy Is ISilaWhatsAppHandleDirectorySecurityPolicy,
                         If(isFinalDirectory, finalShareMode, 1UI))
                 Catch ex As ComponentModel.Win32Exception When ex.NativeErrorCode = 2 OrElse ex.NativeErrorCode = 3
                     ' When creation is off, a missing component closes the handles opened so far
@@ -712,7 +712,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                         Next
                         Return Nothing
                     End If
-                    Dim directoryPolicy = TryCast(_fileSecurityPolicy, IVelratoWhatsAppHandleDirectorySecurityPolicy)
+                    Dim directoryPolicy = TryCast(_fileSecurityPolicy, ISilaWhatsAppHandleDirectorySecurityPolicy)
                     ' Missing intermediate directories are created only when the policy can supply
                     ' a handle descriptor. Those get the shared descriptor, and only the final
                     ' directory gets the restrictive one.
@@ -734,13 +734,13 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                     If directoryBoundary IsNot Nothing Then directoryBoundary("final-directory-created-before-open")
                     handle = VelratoWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(
                         currentPath,
-                        isFinalDirectory AndAlso enforceDirectorySecurity AndAlso TypeOf _fileSecurityPolicy Is IVelratoWhatsAppHandleDirectorySecurityPolicy,
+                        isFinalDirectory AndAlso enforceDirectorySecurity AndAlso TypeOf _fileSecurityPolicy Is ISilaWhatsAppHandleDirectorySecurityPolicy,
                         If(isFinalDirectory, finalShareMode, 1UI))
                 Catch ex As ComponentModel.Win32Exception When ex.NativeErrorCode = 5 AndAlso
                                                                isFinalDirectory AndAlso
                                                                enforceDirectorySecurity AndAlso
                                                                Not ServiceMayNotCreateDirectory() AndAlso
-                                                               TypeOf _fileSecurityPolicy Is IVelratoWhatsAppHandleDirectorySecurityPolicy
+                                                               TypeOf _fileSecurityPolicy Is ISilaWhatsAppHandleDirectorySecurityPolicy
                     ' Access denied on the final directory is repaired only outside service mode
                     ' with a handle policy, and only when the user owns the directory but lacks
                     ' explicit full control. Files inside are then swept with the same rule.
@@ -753,7 +753,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                     If Not repaired Then Throw
                     handle = VelratoWhatsAppWindowsProtectedHandleValidator.OpenDirectoryNoFollow(
                         currentPath,
-                        isFinalDirectory AndAlso enforceDirectorySecurity AndAlso TypeOf _fileSecurityPolicy Is IVelratoWhatsAppHandleDirectorySecurityPolicy,
+                        isFinalDirectory AndAlso enforceDirectorySecurity AndAlso TypeOf _fileSecurityPolicy Is ISilaWhatsAppHandleDirectorySecurityPolicy,
                         If(isFinalDirectory, finalShareMode, 1UI))
                     SweepServiceLockedDirectoryFiles()
                 End Try
@@ -761,12 +761,12 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                 paths.Add(currentPath)
                 directoryValidator.ValidateDirectory(handle, currentPath, root)
             Next
-            Dim chain As New VelratoWhatsAppDirectoryHandleChain([handles], paths)
+            Dim chain As New SilaWhatsAppDirectoryHandleChain([handles], paths)
             failureStage = "SECURITY"
             Try
                 ' The final directory is validated after apply and again after verify, so a swap
                 ' during either step is caught.
-                Dim securityPolicy = If(enforceDirectorySecurity, TryCast(_fileSecurityPolicy, IVelratoWhatsAppHandleDirectorySecurityPolicy), Nothing)
+                Dim securityPolicy = If(enforceDirectorySecurity, TryCast(_fileSecurityPolicy, ISilaWhatsAppHandleDirectorySecurityPolicy), Nothing)
                 If securityPolicy IsNot Nothing Then
                     securityPolicy.Apply(chain.FinalHandle)
                 End If
@@ -927,7 +927,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
     Friend Function AcquireDirectoryAuthority(
         Optional createFinalDirectory As Boolean = True,
         Optional finalShareMode As UInteger = 1UI,
-        Optional enforceDirectorySecurity As Boolean = True) As VelratoWhatsAppDirectoryHandleChain
+        Optional enforceDirectorySecurity As Boolean = True) As SilaWhatsAppDirectoryHandleChain
         Return AcquireProtectedDirectoryChain(createFinalDirectory, finalShareMode, enforceDirectorySecurity)
     End Function
 
@@ -1120,9 +1120,9 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
     ''' The enum's zero value counts as not pending. ReadRotationCore rejects a stored state equal
     ''' to zero, so any marker read back reports pending.
     ''' </summary>
-    Private Shared Function SafeRecoveryStatus(state As VelratoWhatsAppSessionRecoveryState) As VelratoWhatsAppSessionRecoveryStatus
+    Private Shared Function SafeRecoveryStatus(state As VelratoWhatsAppSessionRecoveryState) As SilaWhatsAppSessionRecoveryStatus
         Dim pending = state <> Nothing
-        Return New VelratoWhatsAppSessionRecoveryStatus() With {
+        Return New SilaWhatsAppSessionRecoveryStatus() With {
             .Pending = pending,
             .State = state,
             .DiagnosticCode = If(pending, "WA_SESSION_KEY_RECOVERY_REQUIRED", String.Empty),
@@ -1361,7 +1361,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
                     If afterSet IsNot Nothing Then afterSet("native-rename-after-set", sourcePath, destinationPath)
                     directoryChain.Revalidate(validator, Path.GetPathRoot(_directoryPath))
                     ValidateOpenedHandle(stream, destinationFullPath)
-                    Dim descriptorPolicy = TryCast(_fileSecurityPolicy, IVelratoWhatsAppHandleFileSecurityPolicy)
+                    Dim descriptorPolicy = TryCast(_fileSecurityPolicy, ISilaWhatsAppHandleFileSecurityPolicy)
                     If descriptorPolicy IsNot Nothing Then
                         descriptorPolicy.Apply(stream)
                         descriptorPolicy.Verify(stream)
@@ -1543,7 +1543,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
     ''' </summary>
     Private Sub ApplyOpenedSecurity(stream As FileStream, intendedPath As String)
         Try
-            Dim handleFilePolicy = TryCast(_fileSecurityPolicy, IVelratoWhatsAppHandleFileSecurityPolicy)
+            Dim handleFilePolicy = TryCast(_fileSecurityPolicy, ISilaWhatsAppHandleFileSecurityPolicy)
             If handleFilePolicy IsNot Nothing Then
                 handleFilePolicy.Apply(stream)
             Else
@@ -1556,7 +1556,7 @@ Public NotInheritable Class VelratoWhatsAppSessionKeyStore
 
     Private Sub VerifyOpenedSecurity(stream As FileStream, intendedPath As String)
         Try
-            Dim handleFilePolicy = TryCast(_fileSecurityPolicy, IVelratoWhatsAppHandleFileSecurityPolicy)
+            Dim handleFilePolicy = TryCast(_fileSecurityPolicy, ISilaWhatsAppHandleFileSecurityPolicy)
             If handleFilePolicy IsNot Nothing Then
                 handleFilePolicy.Verify(stream)
             Else

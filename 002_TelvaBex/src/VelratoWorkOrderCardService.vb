@@ -278,7 +278,7 @@ Public NotInheritable Class VelratoWorkOrderCardService
         Dim name As String = If(row.ContainsKey("GarmetraAmalName") AndAlso Not IsDBNull(row("GarmetraAmalName")), Convert.ToString(row("GarmetraAmalName"), Inv).Trim(), "")
         ' This check runs after the id row and the number lock are taken, so the caller must roll
         ' back on this rejection.
-        If name = "" Then Throw New VelratoWebRejection("WEB_NAME_REQUIRED", "work_order.GarmetraAmalName")
+        If name = "" Then Throw New SilaWebRejection("WEB_NAME_REQUIRED", "work_order.GarmetraAmalName")
 
         ' Drops system keys the schema lacks, for example QaidID columns on older databases.
         InsertRow(c, tx, "TblGarmetraAmal", row.Where(Function(p) columns.Contains(p.Key)).ToDictionary(Function(p) p.Key, Function(p) p.Value, StringComparer.OrdinalIgnoreCase))
@@ -303,7 +303,7 @@ Public NotInheritable Class VelratoWorkOrderCardService
         Dim currentLines As List(Of String) = Nothing
 
         If Not CurrentState(c, tx, workOrderId, currentFields, currentLines) Then
-            Throw New VelratoWebRejection("WEB_DOCUMENT_NOT_FOUND", "work_order_id")
+            Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "work_order_id")
         End If
 
         Dim delivered As Boolean = Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx,

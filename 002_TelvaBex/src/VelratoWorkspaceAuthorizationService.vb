@@ -9,11 +9,11 @@ Public NotInheritable Class VelratoWorkspaceAuthorizationService
     End Sub
 
     Private Shared ReadOnly DataScopeSync As New Object
-    Private Shared _cachedDataScope As VelratoWorkspaceDataScope
+    Private Shared _cachedDataScope As SilaWorkspaceDataScope
     Private Shared _cachedDataScopeKey As String = String.Empty
-    Private Shared _lastGoodDataScope As VelratoWorkspaceDataScope
+    Private Shared _lastGoodDataScope As SilaWorkspaceDataScope
     Private Shared _lastGoodDataScopeKey As String = String.Empty
-    Private Shared _failedDataScope As VelratoWorkspaceDataScope
+    Private Shared _failedDataScope As SilaWorkspaceDataScope
     Private Shared _failedDataScopeKey As String = String.Empty
     Private Shared _failedDataScopeUtc As Date
     Private Const FailedDataScopeRetrySeconds As Double = 5.0
@@ -54,8 +54,8 @@ Public NotInheritable Class VelratoWorkspaceAuthorizationService
     End Function
 
     Public Shared Function CreateSnapshot(moduleDefinition As VelratoWorkspaceModuleDefinition,
-                                         permissionEvaluator As Func(Of String, Boolean)) As VelratoWorkspaceAuthorizationSnapshot
-        Dim profile = VelratoWorkspaceDashboardPermissionProfile.FromModule(moduleDefinition)
+                                         permissionEvaluator As Func(Of String, Boolean)) As SilaWorkspaceAuthorizationSnapshot
+        Dim profile = SilaWorkspaceDashboardPermissionProfile.FromModule(moduleDefinition)
         Return BuildSnapshot(moduleDefinition, profile, permissionEvaluator)
     End Function
 
@@ -63,7 +63,7 @@ Public NotInheritable Class VelratoWorkspaceAuthorizationService
     ''' Rebuilds from the same module, profile and evaluator and re-reads the data scope. The
     ''' new snapshot is written back to the module so later readers see it.
     ''' </summary>
-    Public Shared Function Refresh(snapshot As VelratoWorkspaceAuthorizationSnapshot) As VelratoWorkspaceAuthorizationSnapshot
+    Public Shared Function Refresh(snapshot As SilaWorkspaceAuthorizationSnapshot) As SilaWorkspaceAuthorizationSnapshot
         If snapshot Is Nothing Then
             Return Nothing
         End If
@@ -78,13 +78,13 @@ Public NotInheritable Class VelratoWorkspaceAuthorizationService
     End Function
 
     Private Shared Function BuildSnapshot(moduleDefinition As VelratoWorkspaceModuleDefinition,
-                                          profile As VelratoWorkspaceDashboardPermissionProfile,
-                                          permissionEvaluator As Func(Of String, Boolean)) As VelratoWorkspaceAuthorizationSnapshot
-        Dim result = New VelratoWorkspaceAuthorizationSnapshot With {
+                                          profile As SilaWorkspaceDashboardPermissionProfile,
+                                          permissionEvaluator As Func(Of String, Boolean)) As SilaWorkspaceAuthorizationSnapshot
+        Dim result = New SilaWorkspaceAuthorizationSnapshot With {
             .SourceModule = moduleDefinition,
             .PermissionEvaluator = permissionEvaluator
         }
-        result.Profile = If(profile, New VelratoWorkspaceDashboardPermissionProfile())
+        result.Profile = If(profile, New SilaWorkspaceDashboardPermissionProfile())
         result.ModuleKey = If(moduleDefinition?.Key, String.Empty)
         result.Scope = CaptureDataScope()
         result.IsAdministrator = VelratoWorkspaceEffectiveAccessPolicy.IsAdministrator(result.Scope.UserNo)
@@ -204,7 +204,7 @@ Public NotInheritable Class VelratoWorkspaceAuthorizationService
     ''' good scope for that key is served if there is one, otherwise the failed scope. Once the
     ''' window has passed, the read is retried.
     ''' </summary>
-    Private Shared Function CaptureDataScope() As VelratoWorkspaceDataScope
+    Private Shared Function CaptureDataScope() As SilaWorkspaceDataScope
         Dim key = BuildDataScopeCacheKey()
         SyncLock DataScopeSync
             If _cachedDataScope IsNot Nothing AndAlso String.Equals(_cachedDataScopeKey, key, StringComparison.Ordinal) Then
@@ -253,9 +253,9 @@ Public NotInheritable Class VelratoWorkspaceAuthorizationService
     ''' flags or sheets are read. User 0 defaults every flag to true and allows all sheets
     ''' without querying.
     ''' </summary>
-    Private Shared Function CaptureDataScopeUncached() As VelratoWorkspaceDataScope
+    Private Shared Function CaptureDataScopeUncached() As SilaWorkspaceDataScope
         Dim userNo = CurrentUserNumber()
-        Dim scope = New VelratoWorkspaceDataScope With {.UserNo = userNo}
+        Dim scope = New SilaWorkspaceDataScope With {.UserNo = userNo}
         If userNo < 0 Then
             Return scope
         End If
@@ -437,7 +437,7 @@ Public NotInheritable Class VelratoWorkspaceDocumentPageProjection
 
     Public Property DocumentType As Integer
     Public Property Caption As String
-    Public Property Command As VelratoWorkspaceRibbonCommand
+    Public Property Command As SilaWorkspaceRibbonCommand
     Public Property FallbackCommand As VelratoWorkspaceCommandDefinition
     Public Property Sheets As List(Of VelratoWorkspaceDocumentSheetProjection)
 

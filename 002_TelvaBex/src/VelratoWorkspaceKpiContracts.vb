@@ -11,7 +11,7 @@ Public NotInheritable Class VelratoWorkspaceModuleDashboardContext
     Public Property DateRangeRequestVersion As Long
     Public Property SearchText As String = String.Empty
     Public Property CanViewAmounts As Boolean = True
-    Public Property DataScope As VelratoWorkspaceDataScope
+    Public Property DataScope As SilaWorkspaceDataScope
     Public Property SheetID As Integer
     Public Property StoreID As Integer
     Public Property CurrencyID As Integer
@@ -84,7 +84,7 @@ Public NotInheritable Class VelratoWorkspaceDashboardSnapshot
     Public Property TrendBinding As New VelratoWorkspaceChartBindingDefinition()
     Public Property Alerts As New DataTable()
     Public Property MovementColumns As New List(Of VelratoWorkspaceGridColumnDefinition)()
-    Public Property Capabilities As New VelratoWorkspaceDashboardCapabilities()
+    Public Property Capabilities As New SilaWorkspaceDashboardCapabilities()
     Public Property TrendUsesAmount As Boolean = True
     ''' <summary>
     ''' Defaults to local time at construction, not at data load.

@@ -21,8 +21,8 @@ Public NotInheritable Class VelratoWorkspaceModuleDefinition
     Public Property SvgImage As SvgImage
     Public Property RasterImage As Image
     Public Property Groups As New List(Of VelratoWorkspaceCommandGroupDefinition)()
-    Public Property Authorization As VelratoWorkspaceAuthorizationSnapshot
-    Public Property Route As VelratoWorkspaceRouteDescriptor
+    Public Property Authorization As SilaWorkspaceAuthorizationSnapshot
+    Public Property Route As SilaWorkspaceRouteDescriptor
 
     ''' <summary>
     ''' True only if a non-null group holds a non-null command with Allowed set; Enabled is ignored.
@@ -75,7 +75,7 @@ Public NotInheritable Class VelratoWorkspaceCommandDefinition
     Public Property DocumentInfo As VelratoWorkspaceDocumentCommandInfo
     Public Property SheetID As Integer
     Public Property BaseDocumentType As Integer
-    Public Property Route As VelratoWorkspaceRouteDescriptor
+    Public Property Route As SilaWorkspaceRouteDescriptor
 
     Public ReadOnly Property TileImage As Image
         Get

@@ -9,13 +9,13 @@ Imports DevExpress.Data
 ''' Base contract for workspace dashboard data providers.
 ''' </summary>
 Public MustInherit Class VelratoWorkspaceModuleDashboardProviderBase
-    Implements IVelratoWorkspaceModuleDashboardProvider
+    Implements ISilaWorkspaceModuleDashboardProvider
 
-    Public MustOverride ReadOnly Property ProviderKey As String Implements IVelratoWorkspaceModuleDashboardProvider.ProviderKey
+    Public MustOverride ReadOnly Property ProviderKey As String Implements ISilaWorkspaceModuleDashboardProvider.ProviderKey
 
-    Public MustOverride Function LoadAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As Threading.CancellationToken) As Task(Of VelratoWorkspaceModuleDashboardSnapshot) Implements IVelratoWorkspaceModuleDashboardProvider.LoadAsync
+    Public MustOverride Function LoadAsync(context As VelratoWorkspaceModuleDashboardContext, cancellationToken As Threading.CancellationToken) As Task(Of SilaWorkspaceModuleDashboardSnapshot) Implements ISilaWorkspaceModuleDashboardProvider.LoadAsync
 
-    Public Overridable ReadOnly Property CanViewAmounts As Boolean Implements IVelratoWorkspaceModuleDashboardProvider.CanViewAmounts
+    Public Overridable ReadOnly Property CanViewAmounts As Boolean Implements ISilaWorkspaceModuleDashboardProvider.CanViewAmounts
         Get
             Return VelratoSalesWorkspaceDataService.CanCurrentUserViewAmounts()
         End Get
@@ -160,7 +160,7 @@ Public MustInherit Class VelratoWorkspaceModuleDashboardProviderBase
         Return Convert.ToDecimal(row(columnName), CultureInfo.InvariantCulture)
     End Function
 
-    Protected Shared Sub AddMetric(snapshot As VelratoWorkspaceModuleDashboardSnapshot, caption As String, value As Decimal, kind As VelratoWorkspaceMetricKind, Optional key As String = "", Optional sensitive As Boolean = False, Optional availability As VelratoWorkspaceMetricAvailability = VelratoWorkspaceMetricAvailability.Available, Optional drilldownKey As String = "", Optional drilldownValue As String = "", Optional scope As String = "CurrentPeriod", Optional sourceExpression As String = "", Optional grain As String = "", Optional displayValue As String = "")
+    Protected Shared Sub AddMetric(snapshot As SilaWorkspaceModuleDashboardSnapshot, caption As String, value As Decimal, kind As VelratoWorkspaceMetricKind, Optional key As String = "", Optional sensitive As Boolean = False, Optional availability As VelratoWorkspaceMetricAvailability = VelratoWorkspaceMetricAvailability.Available, Optional drilldownKey As String = "", Optional drilldownValue As String = "", Optional scope As String = "CurrentPeriod", Optional sourceExpression As String = "", Optional grain As String = "", Optional displayValue As String = "")
         snapshot.Metrics.Add(New VelratoWorkspaceMetric With {
             .Key = key,
             .Caption = caption,
@@ -194,7 +194,7 @@ Public MustInherit Class VelratoWorkspaceModuleDashboardProviderBase
         }
     End Function
 
-    Protected Shared Sub SetDetailColumns(snapshot As VelratoWorkspaceModuleDashboardSnapshot, ParamArray columns As VelratoWorkspaceGridColumnDefinition())
+    Protected Shared Sub SetDetailColumns(snapshot As SilaWorkspaceModuleDashboardSnapshot, ParamArray columns As VelratoWorkspaceGridColumnDefinition())
         If snapshot Is Nothing Then Return
         ' Existing columns are cleared even when no new ones are given. Null entries are dropped.
         snapshot.DetailColumns.Clear()
@@ -219,7 +219,7 @@ Public MustInherit Class VelratoWorkspaceModuleDashboardProviderBase
         Return VelratoSalesWorkspaceDataService.CanCurrentUserViewAmounts()
     End Function
 
-    Protected Shared Sub AddAlert(snapshot As VelratoWorkspaceModuleDashboardSnapshot, title As String, alertText As String, categoryName As String)
+    Protected Shared Sub AddAlert(snapshot As SilaWorkspaceModuleDashboardSnapshot, title As String, alertText As String, categoryName As String)
         ' Alerts with a blank title are dropped silently.
         If snapshot Is Nothing OrElse String.IsNullOrWhiteSpace(title) Then Return
         ' The table and its columns are created on first use.

@@ -84,7 +84,7 @@ Public NotInheritable Class VelratoWorkspaceSessionShortcutService
         Dim ensureResult = Await EnsureReadyAsync(sessionKey).ConfigureAwait(False)
         If Not ensureResult.Success Then Return VelratoWorkspaceShortcutLoadResult.Failed(sessionKey, ensureResult.ErrorMessage)
         Try
-            Dim items As New List(Of VelratoWorkspaceShortcutDefinition)()
+            Dim items As New List(Of SilaWorkspaceShortcutDefinition)()
             Using connection As New SqlConnection(sessionKey.ConnectionStringValue)
                 Using command As New SqlCommand("SELECT WorkspaceShortcutID,UserNo,TargetKind,TargetKey,ModuleKey,SourceCommandName,DocumentType,SheetID,DisplayOrder " &
                                                 "FROM dbo.TblWorkspaceShortcut WHERE UserNo=@UserNo AND ISNULL(Del,0)<>1 ORDER BY DisplayOrder,WorkspaceShortcutID", connection)
@@ -95,7 +95,7 @@ Public NotInheritable Class VelratoWorkspaceSessionShortcutService
                             ' NULL columns become 0 or Nothing here. This mirrors
                             ' AddRouteParameters, which stores DocumentType and SheetID values
                             ' of 0 or less as NULL.
-                            Dim route As New VelratoWorkspaceRouteDescriptor With {
+                            Dim route As New SilaWorkspaceRouteDescriptor With {
                                 .TargetKind = CType(ToInteger(reader("TargetKind")), VelratoWorkspaceShortcutTargetKind),
                                 .ModuleKey = Convert.ToString(reader("ModuleKey"), CultureInfo.InvariantCulture),
                                 .SourceCommandName = Convert.ToString(reader("SourceCommandName"), CultureInfo.InvariantCulture),
@@ -105,7 +105,7 @@ Public NotInheritable Class VelratoWorkspaceSessionShortcutService
                             ' Rows that fail validation or point to ModuleApplication are
                             ' skipped silently. SaveAsync uses the same rule to refuse them.
                             If route.IsValid AndAlso route.TargetKind <> VelratoWorkspaceShortcutTargetKind.ModuleApplication Then
-                                items.Add(New VelratoWorkspaceShortcutDefinition With {
+                                items.Add(New SilaWorkspaceShortcutDefinition With {
                                     .WorkspaceShortcutID = ToLong(reader("WorkspaceShortcutID")),
                                     .UserNo = sessionKey.UserNo,
                                     .DisplayOrder = ToInteger(reader("DisplayOrder")),
@@ -125,7 +125,7 @@ Public NotInheritable Class VelratoWorkspaceSessionShortcutService
         End Try
     End Function
 
-    Public Async Function SaveAsync(sessionKey As VelratoWorkspaceShortcutSessionKey, route As VelratoWorkspaceRouteDescriptor) As Task(Of VelratoWorkspaceShortcutOperationResult)
+    Public Async Function SaveAsync(sessionKey As VelratoWorkspaceShortcutSessionKey, route As SilaWorkspaceRouteDescriptor) As Task(Of VelratoWorkspaceShortcutOperationResult)
         If sessionKey Is Nothing OrElse Not sessionKey.IsValid OrElse route Is Nothing OrElse Not route.IsValid OrElse route.TargetKind = VelratoWorkspaceShortcutTargetKind.ModuleApplication Then Return VelratoWorkspaceShortcutOperationResult.Failed("لا يمكن تثبيت هذا العنصر كاختصار.")
         Dim ensureResult = Await EnsureReadyAsync(sessionKey).ConfigureAwait(False)
         If Not ensureResult.Success Then Return ensureResult
@@ -221,7 +221,7 @@ Public NotInheritable Class VelratoWorkspaceSessionShortcutService
         End Try
     End Function
 
-    Private Shared Sub AddRouteParameters(command As SqlCommand, userNo As Long, route As VelratoWorkspaceRouteDescriptor)
+    Private Shared Sub AddRouteParameters(command As SqlCommand, userNo As Long, route As SilaWorkspaceRouteDescriptor)
         command.Parameters.Add("@UserNo", SqlDbType.BigInt).Value = userNo
         command.Parameters.Add("@TargetKind", SqlDbType.Int).Value = CInt(route.TargetKind)
         command.Parameters.Add("@TargetKey", SqlDbType.NVarChar, 300).Value = route.TargetKey

@@ -374,7 +374,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
             If page Is Nothing OrElse Not page.Visible Then Continue For
 
             Dim groupName = "groupWorkspaceShortcuts_" & SafeName(page.Name)
-            Dim group = VelratoWorkspaceDynamicRibbonManager.FindGroupByName(page, groupName)
+            Dim group = SilaWorkspaceDynamicRibbonManager.FindGroupByName(page, groupName)
             If group IsNot Nothing Then
                 ' Keeps the shortcut group as the last group on each page. It is moved back to the
                 ' end if other groups were added after it.
@@ -443,7 +443,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
         If _ribbon Is Nothing OrElse _ribbon.IsDisposed OrElse _ribbon.Parent Is Nothing Then Return
 
         ' More than one visible page selects MultiScreen; zero or one selects SingleScreen.
-        Dim mode = If(VelratoWorkspaceDynamicRibbonManager.CountVisiblePages(_ribbon) > 1,
+        Dim mode = If(SilaWorkspaceDynamicRibbonManager.CountVisiblePages(_ribbon) > 1,
                       VelratoWorkspaceRibbonPresentationMode.MultiScreen,
                       VelratoWorkspaceRibbonPresentationMode.SingleScreen)
         VelratoWorkspaceRibbonLayoutPolicy.Apply(_ribbon, _ribbon.Parent, mode)
@@ -596,7 +596,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
         ' A generated group is removed from every page that holds it before being disposed.
         For Each group In _generatedGroups.ToArray()
             For Each page As RibbonPage In _ribbon.Pages
-                If VelratoWorkspaceDynamicRibbonManager.ContainsGroup(page, group) Then page.Groups.Remove(group)
+                If SilaWorkspaceDynamicRibbonManager.ContainsGroup(page, group) Then page.Groups.Remove(group)
             Next
             group.Dispose()
         Next

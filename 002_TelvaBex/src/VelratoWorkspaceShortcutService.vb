@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 Imports System.Globalization
 
 Public NotInheritable Class VelratoWorkspaceShortcutService
-    Implements IVelratoWorkspaceShortcutService
+    Implements ISilaWorkspaceShortcutService
 
     ''' <summary>
     ''' One schema task per database, shared by concurrent callers. The key comes from
@@ -12,7 +12,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutService
     ''' </summary>
     Private Shared ReadOnly SchemaTasks As New ConcurrentDictionary(Of String, Task(Of VelratoWorkspaceShortcutOperationResult))(StringComparer.OrdinalIgnoreCase)
 
-    Public Async Function EnsureReadyAsync() As Task(Of VelratoWorkspaceShortcutOperationResult) Implements IVelratoWorkspaceShortcutService.EnsureReadyAsync
+    Public Async Function EnsureReadyAsync() As Task(Of VelratoWorkspaceShortcutOperationResult) Implements ISilaWorkspaceShortcutService.EnsureReadyAsync
         ' Read the connection string once, so the cache key and the schema script use the same
         ' value even if the shared connection changes mid-call.
         Dim currentConnectionString = ConnectionString()
@@ -32,8 +32,8 @@ Public NotInheritable Class VelratoWorkspaceShortcutService
         Return result
     End Function
 
-    Public Async Function LoadAsync(userNo As Long) As Task(Of List(Of VelratoWorkspaceShortcutDefinition)) Implements IVelratoWorkspaceShortcutService.LoadAsync
-        Dim definitions As New List(Of VelratoWorkspaceShortcutDefinition)()
+    Public Async Function LoadAsync(userNo As Long) As Task(Of List(Of SilaWorkspaceShortcutDefinition)) Implements ISilaWorkspaceShortcutService.LoadAsync
+        Dim definitions As New List(Of SilaWorkspaceShortcutDefinition)()
         ' A negative user number or a missing connection gives an empty list. User number 0 is
         ' accepted.
         If userNo < 0 OrElse String.IsNullOrWhiteSpace(ConnectionString()) Then Return definitions
@@ -50,7 +50,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutService
                     Await connection.OpenAsync().ConfigureAwait(False)
                     Using reader = Await command.ExecuteReaderAsync().ConfigureAwait(False)
                         While Await reader.ReadAsync().ConfigureAwait(False)
-                            Dim route As New VelratoWorkspaceRouteDescriptor With {
+                            Dim route As New SilaWorkspaceRouteDescriptor With {
                                 .TargetKind = CType(ToInteger(reader("TargetKind")), VelratoWorkspaceShortcutTargetKind),
                                 .ModuleKey = Convert.ToString(reader("ModuleKey"), CultureInfo.InvariantCulture),
                                 .SourceCommandName = Convert.ToString(reader("SourceCommandName"), CultureInfo.InvariantCulture),
@@ -61,7 +61,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutService
                             ' Invalid routes and ModuleApplication targets are never returned.
                             ' SaveAsync also refuses to store ModuleApplication targets.
                             If route.IsValid AndAlso route.TargetKind <> VelratoWorkspaceShortcutTargetKind.ModuleApplication Then
-                                definitions.Add(New VelratoWorkspaceShortcutDefinition With {
+                                definitions.Add(New SilaWorkspaceShortcutDefinition With {
                                     .WorkspaceShortcutID = ToLong(reader("WorkspaceShortcutID")),
                                     .UserNo = userNo,
                                     .DisplayOrder = ToInteger(reader("DisplayOrder")),
@@ -80,7 +80,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutService
         Return definitions
     End Function
 
-    Public Async Function SaveAsync(userNo As Long, route As VelratoWorkspaceRouteDescriptor) As Task(Of VelratoWorkspaceShortcutOperationResult) Implements IVelratoWorkspaceShortcutService.SaveAsync
+    Public Async Function SaveAsync(userNo As Long, route As SilaWorkspaceRouteDescriptor) As Task(Of VelratoWorkspaceShortcutOperationResult) Implements ISilaWorkspaceShortcutService.SaveAsync
         If userNo < 0 OrElse route Is Nothing OrElse
            Not route.IsValid OrElse
            route.TargetKind = VelratoWorkspaceShortcutTargetKind.ModuleApplication OrElse
@@ -99,7 +99,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutService
             Sub(command) AddRouteParameters(command, userNo, route)).ConfigureAwait(False)
     End Function
 
-    Public Async Function RemoveAsync(userNo As Long, targetKey As String) As Task(Of VelratoWorkspaceShortcutOperationResult) Implements IVelratoWorkspaceShortcutService.RemoveAsync
+    Public Async Function RemoveAsync(userNo As Long, targetKey As String) As Task(Of VelratoWorkspaceShortcutOperationResult) Implements ISilaWorkspaceShortcutService.RemoveAsync
         If userNo < 0 OrElse String.IsNullOrWhiteSpace(targetKey) OrElse String.IsNullOrWhiteSpace(ConnectionString()) Then
             Return VelratoWorkspaceShortcutOperationResult.Failed("تعذر تحديد الاختصار المطلوب حذفه.")
         End If
@@ -117,7 +117,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutService
             End Sub).ConfigureAwait(False)
     End Function
 
-    Public Async Function SaveOrderAsync(userNo As Long, orderedTargetKeys As IEnumerable(Of String)) As Task(Of VelratoWorkspaceShortcutOperationResult) Implements IVelratoWorkspaceShortcutService.SaveOrderAsync
+    Public Async Function SaveOrderAsync(userNo As Long, orderedTargetKeys As IEnumerable(Of String)) As Task(Of VelratoWorkspaceShortcutOperationResult) Implements ISilaWorkspaceShortcutService.SaveOrderAsync
         If userNo < 0 OrElse orderedTargetKeys Is Nothing OrElse String.IsNullOrWhiteSpace(ConnectionString()) Then
             Return VelratoWorkspaceShortcutOperationResult.Failed("تعذر حفظ ترتيب الاختصارات.")
         End If
@@ -239,7 +239,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutService
         Return "تعذر حفظ الاختصار في قاعدة بيانات الشركة الحالية: " & ex.Message
     End Function
 
-    Private Shared Sub AddRouteParameters(command As SqlCommand, userNo As Long, route As VelratoWorkspaceRouteDescriptor)
+    Private Shared Sub AddRouteParameters(command As SqlCommand, userNo As Long, route As SilaWorkspaceRouteDescriptor)
         command.Parameters.Add("@UserNo", SqlDbType.BigInt).Value = userNo
         command.Parameters.Add("@TargetKind", SqlDbType.Int).Value = CInt(route.TargetKind)
         command.Parameters.Add("@TargetKey", SqlDbType.NVarChar, 300).Value = route.TargetKey

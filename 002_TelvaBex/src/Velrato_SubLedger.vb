@@ -9,7 +9,7 @@ Public NotInheritable Class VelratoSubLedgerPickScope
     Public Property Role As VelratoSubLedgerPickRole
     Public Property DefaultControlID As Long
 
-    Public ReadOnly Property Controls As New List(Of VelratoSubLedgerControl)
+    Public ReadOnly Property Controls As New List(Of SilaSubLedgerControl)
     Public ReadOnly Property DeniedTypes As New List(Of String)
 
     ''' <summary>هل النطاق مفعّل.</summary>
@@ -81,7 +81,7 @@ Public NotInheritable Class VelratoSubLedgerPickScope
             ' TreeID 0 marks the "all" row, and it always comes before the control rows.
             Rows.Add(New VelratoSubLedgerLookupRow With {.TreeID = 0, .TypeCaption = "", .AccountName = Me.AllCaption, .DisplayName = Me.AllCaption})
         End If
-        For Each Ctrl As VelratoSubLedgerControl In Me.Controls
+        For Each Ctrl As SilaSubLedgerControl In Me.Controls
             Rows.Add(New VelratoSubLedgerLookupRow With {
                 .TreeID = Ctrl.TreeID,
                 .TypeCaption = VelratoSubLedgerControlService.PartyTypeCaption(Ctrl.PartyType),

@@ -90,15 +90,15 @@ Public NotInheritable Class VelratoDeviceBindingPolicy
     ''' before anything else is checked.
     ''' </summary>
     Public Shared Function Evaluate(ByVal storedFingerprint As String, ByVal currentFingerprint As String,
-                                    ByVal isMachineProtected As Boolean) As VelratoDeviceBindingStatus
+                                    ByVal isMachineProtected As Boolean) As SilaDeviceBindingStatus
         Dim stored As String = If(storedFingerprint, String.Empty).Trim()
         Dim current As String = If(currentFingerprint, String.Empty).Trim()
 
-        If stored.Length = 0 Then Return VelratoDeviceBindingStatus.VerificationRequired
-        If current.Length = 0 Then Return If(isMachineProtected, VelratoDeviceBindingStatus.Match, VelratoDeviceBindingStatus.Mismatch)
-        If Not String.Equals(stored, current, StringComparison.OrdinalIgnoreCase) Then Return VelratoDeviceBindingStatus.Mismatch
+        If stored.Length = 0 Then Return SilaDeviceBindingStatus.VerificationRequired
+        If current.Length = 0 Then Return If(isMachineProtected, SilaDeviceBindingStatus.Match, SilaDeviceBindingStatus.Mismatch)
+        If Not String.Equals(stored, current, StringComparison.OrdinalIgnoreCase) Then Return SilaDeviceBindingStatus.Mismatch
         ' Matching fingerprints give Mixed rather than Match when the machine is not protected.
-        Return If(isMachineProtected, VelratoDeviceBindingStatus.Match, VelratoDeviceBindingStatus.Mixed)
+        Return If(isMachineProtected, SilaDeviceBindingStatus.Match, SilaDeviceBindingStatus.Mixed)
     End Function
 End Class
 

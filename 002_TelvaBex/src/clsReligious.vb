@@ -30,7 +30,7 @@ Public NotInheritable Class SilaReligiousSchedulePlanner
                                       rangeStart As DateTimeOffset,
                                       rangeEnd As DateTimeOffset,
                                       userId As Integer,
-                                      preferences As SilaReligiousNotificationPreferences) As List(Of SilaReligiousScheduledEvent)
+                                      preferences As VelratoReligiousNotificationPreferences) As List(Of SilaReligiousScheduledEvent)
         Dim result As New List(Of SilaReligiousScheduledEvent)()
         If package Is Nothing OrElse preferences Is Nothing OrElse String.IsNullOrWhiteSpace(cityCode) Then
             Return result
@@ -63,7 +63,7 @@ Public NotInheritable Class SilaReligiousSchedulePlanner
 
     ''' <summary>Filters out events already delivered for the same user/day/item.</summary>
     Public Shared Function RemoveDelivered(events As IEnumerable(Of SilaReligiousScheduledEvent),
-                                           state As SilaReligiousDeviceState) As List(Of SilaReligiousScheduledEvent)
+                                           state As VelratoReligiousDeviceState) As List(Of SilaReligiousScheduledEvent)
         If events Is Nothing Then Return New List(Of SilaReligiousScheduledEvent)()
         If state Is Nothing OrElse state.DeliveredEvents Is Nothing Then Return events.ToList()
         ' Matching is by DeduplicationKey only; EventId plays no part in suppression.
@@ -85,7 +85,7 @@ Public NotInheritable Class SilaReligiousSchedulePlanner
     End Function
 
     ''' <summary>Tests whether the previously trusted mark indicates a suspicious backward clock move.</summary>
-    Public Shared Function HasUnsafeClockRollback(state As SilaReligiousDeviceState, nowUtc As DateTimeOffset) As Boolean
+    Public Shared Function HasUnsafeClockRollback(state As VelratoReligiousDeviceState, nowUtc As DateTimeOffset) As Boolean
         If state Is Nothing OrElse Not state.LastTrustedUtc.HasValue Then Return False
         ' Backward moves of up to two minutes are tolerated: with last trusted 10:03 UTC, now
         ' 10:00 is a rollback (10:00 < 10:01), but with last trusted 10:01:30, now 10:00 is not.
@@ -127,7 +127,7 @@ Public NotInheritable Class SilaReligiousSchedulePlanner
                     .EventType = "prayer",
                     .OccursAt = occursAt,
                     .TitleAr = title,
-                    .DeduplicationKey = SilaReligiousDeviceStateStore.BuildDeviceEventKey("prayer", cityCode, day.GregorianDate, prayerKey),
+                    .DeduplicationKey = VelratoReligiousDeviceStateStore.BuildDeviceEventKey("prayer", cityCode, day.GregorianDate, prayerKey),
                     .CanNotify = True,
                     .IsUserScoped = False
                 })
@@ -142,7 +142,7 @@ Public NotInheritable Class SilaReligiousSchedulePlanner
                                            sourceDate As Date,
                                            rangeStart As DateTimeOffset,
                                            rangeEnd As DateTimeOffset,
-                                           preferences As SilaReligiousNotificationPreferences)
+                                           preferences As VelratoReligiousNotificationPreferences)
         If preferences.OccasionNotifications Then
             For Each reminder In SilaReligiousReminderResolver.ResolveForSourceDate(package, cityCode, sourceDate)
                 If reminder.StartsAt >= rangeStart AndAlso reminder.StartsAt < rangeEnd Then
@@ -160,7 +160,7 @@ Public NotInheritable Class SilaReligiousSchedulePlanner
                         .EventType = type,
                         .OccursAt = reminder.StartsAt,
                         .TitleAr = reminder.CaptionAr,
-                        .DeduplicationKey = SilaReligiousDeviceStateStore.BuildDeviceEventKey(type, cityCode, reminder.TargetDate, reminder.RuleId),
+                        .DeduplicationKey = VelratoReligiousDeviceStateStore.BuildDeviceEventKey(type, cityCode, reminder.TargetDate, reminder.RuleId),
                         .CanNotify = reminder.CanNotify,
                         .IsUserScoped = False
                     })
@@ -176,7 +176,7 @@ Public NotInheritable Class SilaReligiousSchedulePlanner
                                        dateValue As Date,
                                        rangeStart As DateTimeOffset,
                                        rangeEnd As DateTimeOffset,
-                                       preferences As SilaReligiousNotificationPreferences)
+                                       preferences As VelratoReligiousNotificationPreferences)
         If Not preferences.DailyContentNotifications Then Return
         Dim content = SilaReligiousContentService.SelectDailyContent(package, dateValue)
         If content Is Nothing Then Return
@@ -187,7 +187,7 @@ Public NotInheritable Class SilaReligiousSchedulePlanner
                 .EventType = "content",
                 .OccursAt = occursAt,
                 .TitleAr = content.TextAr,
-                .DeduplicationKey = SilaReligiousDeviceStateStore.BuildUserContentEventKey(userId, dateValue, content.Id),
+                .DeduplicationKey = VelratoReligiousDeviceStateStore.BuildUserContentEventKey(userId, dateValue, content.Id),
                 .CanNotify = True,
                 .IsUserScoped = True
             })
@@ -201,7 +201,7 @@ Public NotInheritable Class SilaReligiousSchedulePlanner
                                     dateValue As Date,
                                     rangeStart As DateTimeOffset,
                                     rangeEnd As DateTimeOffset,
-                                    preferences As SilaReligiousNotificationPreferences)
+                                    preferences As VelratoReligiousNotificationPreferences)
         If Not preferences.OccasionNotifications Then Return
         ' This is 09:05, five minutes after daily content at 09:00, so occasions sort after that
         ' day's content. The range is checked before ResolveOccasions is called.
@@ -217,7 +217,7 @@ Public NotInheritable Class SilaReligiousSchedulePlanner
                 .EventType = "occasion",
                 .OccursAt = occursAt,
                 .TitleAr = caption,
-                .DeduplicationKey = SilaReligiousDeviceStateStore.BuildDeviceEventKey("occasion", cityCode, dateValue, occasion.Id),
+                .DeduplicationKey = VelratoReligiousDeviceStateStore.BuildDeviceEventKey("occasion", cityCode, dateValue, occasion.Id),
                 .CanNotify = occasion.CanSendDefinitiveNotification,
                 .IsUserScoped = False
             })
@@ -251,7 +251,7 @@ Public NotInheritable Class SilaReligiousScheduleService
     Implements IDisposable
 
     Private ReadOnly _packageProvider As Func(Of SilaReligiousPackage)
-    Private ReadOnly _stateStore As SilaReligiousDeviceStateStore
+    Private ReadOnly _stateStore As VelratoReligiousDeviceStateStore
     Private ReadOnly _notificationHandler As Action(Of SilaReligiousScheduledEvent)
     Private ReadOnly _utcNowProvider As Func(Of DateTimeOffset)
     Private ReadOnly _syncRoot As New Object()
@@ -259,14 +259,14 @@ Public NotInheritable Class SilaReligiousScheduleService
     Private _running As Boolean
     Private _cityCode As String
     Private _userId As Integer
-    Private _preferences As SilaReligiousNotificationPreferences
+    Private _preferences As VelratoReligiousNotificationPreferences
     Private _lastError As String
 
     Public Event DiagnosticChanged(message As String)
 
     ''' <summary>Creates a schedule service with testable notification and package abstractions.</summary>
     Public Sub New(packageProvider As Func(Of SilaReligiousPackage),
-                   stateStore As SilaReligiousDeviceStateStore,
+                   stateStore As VelratoReligiousDeviceStateStore,
                    notificationHandler As Action(Of SilaReligiousScheduledEvent),
                    utcNowProvider As Func(Of DateTimeOffset))
         If packageProvider Is Nothing Then Throw New ArgumentNullException(NameOf(packageProvider))
@@ -288,7 +288,7 @@ Public NotInheritable Class SilaReligiousScheduleService
     End Property
 
     ''' <summary>Starts schedule planning and computes the first timer.</summary>
-    Public Sub Start(userId As Integer, cityCode As String, preferences As SilaReligiousNotificationPreferences)
+    Public Sub Start(userId As Integer, cityCode As String, preferences As VelratoReligiousNotificationPreferences)
         SyncLock _syncRoot
             _userId = userId
             _cityCode = cityCode
@@ -338,11 +338,11 @@ Public NotInheritable Class SilaReligiousScheduleService
         Sub(latest)
             latest.LastTrustedUtc = nowUtc
             ' The 45-day cutoff is well beyond the 8-day planning horizon.
-            SilaReligiousDeviceStateStore.PruneDeliveredEvents(latest, nowUtc.AddDays(-45))
+            VelratoReligiousDeviceStateStore.PruneDeliveredEvents(latest, nowUtc.AddDays(-45))
         End Sub)
 
         Dim cityCode As String
-        Dim preferences As SilaReligiousNotificationPreferences
+        Dim preferences As VelratoReligiousNotificationPreferences
         Dim userId As Integer
         Dim wasInError As Boolean
         SyncLock _syncRoot

@@ -40,7 +40,7 @@ Public Class frmActivate
     ''' throws. It never exits or restarts the application. A local entry instead captures the
     ''' current licence work.
     ''' </summary>
-    Public Sub New(company As VelratoCloudCompany)
+    Public Sub New(company As SilaCloudCompany)
         InitializeComponent()
         _entryProduct = SystemTypeName
         Dim companyName As String
@@ -524,7 +524,7 @@ Public Class frmActivate
     ''' both still current. Otherwise the result is dropped, so a late answer cannot overwrite newer
     ''' licence work.
     ''' </summary>
-    Private Function AcceptRefreshedEntryWork(result As VelratoLicenseRefreshResult) As Boolean
+    Private Function AcceptRefreshedEntryWork(result As SilaLicenseRefreshResult) As Boolean
         If IsDisposed OrElse
            Not String.Equals(_entryProduct, SystemTypeName, StringComparison.Ordinal) OrElse
            VelratoCloudRuntime.IsOnline OrElse
@@ -605,7 +605,7 @@ Public Class frmActivate
     ''' </summary>
     Private Sub BackgroundWorker1_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
         Try
-            If _discovery.Response.Outcome = VelratoGroupedOutcome.Grouped Then
+            If _discovery.Response.Outcome = SilaGroupedOutcome.Grouped Then
                 Dim grouped = VelratoActivationRuntime.ActivateGroupedWithStatus(_discovery, _selectedBusiness)
                 activeflg = grouped IsNot Nothing AndAlso grouped.Allowed
                 If Not activeflg Then
@@ -822,7 +822,7 @@ Public Class frmActivate
         ' Only the ungrouped route opened Sec_Ref.OnlineServerConn, so only it closes the
         ' connection. Close and Dispose are guarded separately, so a failure in one still runs the
         ' other.
-        If _discovery IsNot Nothing AndAlso _discovery.Response.Outcome = VelratoGroupedOutcome.Ungrouped Then
+        If _discovery IsNot Nothing AndAlso _discovery.Response.Outcome = SilaGroupedOutcome.Ungrouped Then
             Dim connection = Sec_Ref.OnlineServerConn
             If connection IsNot Nothing Then
                 Try
@@ -908,7 +908,7 @@ Public Class frmActivate
     ''' pending. Otherwise the details dialog opens, with an information icon when the replacement
     ''' was allowed but cleanup is pending.
     ''' </summary>
-    Private Sub ShowReplacementResult(result As VelratoActivationReplacementResult)
+    Private Sub ShowReplacementResult(result As SilaActivationReplacementResult)
         Dim message = VelratoActivationRuntime.ReplacementOutcomeMessage(result)
         _entryStatus.Text = message
         If result.Allowed AndAlso Not result.CleanupPending Then
@@ -1229,7 +1229,7 @@ Public Class frmActivate
             Else
                 ' Only Refreshed or Unchanged results reload the status caption. Other results
                 ' show just their message.
-                Dim refreshed = Await Task.Run(Function() VelratoActivationRuntime.TryRefreshLicenseOnline(VelratoLicenseRefreshMode.Manual, 8, _entryWork))
+                Dim refreshed = Await Task.Run(Function() VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Manual, 8, _entryWork))
                 If AcceptRefreshedEntryWork(refreshed) Then
                     _entryStatus.Text = refreshed.Message
                     If refreshed.Status = VelratoLicenseRefreshStatus.Refreshed OrElse
@@ -1296,7 +1296,7 @@ Public Class frmActivate
             If Not VelratoActivationRuntime.IsLicenseWorkCurrent(work) Then
                 Return
             End If
-            If _discovery.Response.Outcome = VelratoGroupedOutcome.Grouped Then
+            If _discovery.Response.Outcome = SilaGroupedOutcome.Grouped Then
                 If work.Route = VelratoLicenseRoute.None OrElse work.Route = VelratoLicenseRoute.Unknown Then
                     ' No company is selected yet: make sure the subscription's company does not
                     ' already exist locally before offering to create it.
@@ -1377,7 +1377,7 @@ Public Class frmActivate
                         _selectedBusiness = groupedNames(list.SelectedIndex).BusinessId
                     End Using
                 End If
-            ElseIf SystemTypeName <> VelratoName AndAlso _discovery.Response.Outcome = VelratoGroupedOutcome.Ungrouped AndAlso
+            ElseIf SystemTypeName <> VelratoName AndAlso _discovery.Response.Outcome = SilaGroupedOutcome.Ungrouped AndAlso
                work.Route = VelratoLicenseRoute.Grouped Then
                 ' A grouped company may only switch to this code when its subscription was deleted.
                 Dim deletedDiscovery = _discovery
@@ -1409,16 +1409,16 @@ Public Class frmActivate
                 ' be ungrouped, or the switch stops there.
                 _discovery = Await Task.Run(Function() VelratoActivationRuntime.DiscoverActivation(releasedWork, _enteredCode, _enteredPassword))
                 If Not (VelratoActivationRuntime.IsLicenseWorkCurrent(releasedWork) AndAlso
-                        _discovery.Response.Outcome = VelratoGroupedOutcome.Ungrouped) Then
+                        _discovery.Response.Outcome = SilaGroupedOutcome.Ungrouped) Then
                     DevExpress.XtraEditors.XtraMessageBox.Show(Me,
                         VelratoGroupedActivationService.DiscoveryFailureMessage(_discovery.Response, False),
                         "التفعيل")
                     Return
                 End If
-            ElseIf _discovery.Response.Outcome <> VelratoGroupedOutcome.Ungrouped OrElse
+            ElseIf _discovery.Response.Outcome <> SilaGroupedOutcome.Ungrouped OrElse
                    (SystemTypeName <> VelratoName AndAlso work.Route = VelratoLicenseRoute.Grouped) Then
                 If SystemTypeName = VelratoName Then
-                    ShowReplacementResult(New VelratoActivationReplacementResult() With {
+                    ShowReplacementResult(New SilaActivationReplacementResult() With {
                         .Status = _discovery.Response.ResultCode
                     })
                 Else
@@ -1453,7 +1453,7 @@ Public Class frmActivate
                     Return
                 End If
                 If Not plan.Preflight.Allowed Then
-                    ShowReplacementResult(New VelratoActivationReplacementResult() With {
+                    ShowReplacementResult(New SilaActivationReplacementResult() With {
                         .Status = plan.Preflight.ResultCode
                     })
                     Return
@@ -1488,7 +1488,7 @@ Public Class frmActivate
         Catch ex As Exception
             Trace.WriteLine("Activation discovery failed. ErrorType=" & ex.GetType().Name)
             If SystemTypeName = VelratoName Then
-                ShowReplacementResult(New VelratoActivationReplacementResult() With {
+                ShowReplacementResult(New SilaActivationReplacementResult() With {
                     .Status = "REPLACEMENT_ATTEMPT_FAILED",
                     .Failure = ex
                 })

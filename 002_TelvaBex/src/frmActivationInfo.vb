@@ -11,7 +11,7 @@ Public Class frmActivationInfo
     Private oldActivaitionModule_Vaule As String = ""
 
     '' Result from the background license refresh.
-    Private RefreshResult As VelratoLicenseRefreshResult = Nothing
+    Private RefreshResult As SilaLicenseRefreshResult = Nothing
 
     Private _suspendInProgress As Boolean
     ''' <summary>True when another part of the app should auto-open licensing UI after the user confirmed activation removal.</summary>
@@ -196,7 +196,7 @@ Public Class frmActivationInfo
 
         ' Runs on the worker thread and must not touch controls. The licence work passed in was
         ' captured on the UI thread.
-        RefreshResult = VelratoActivationRuntime.TryRefreshLicenseOnline(VelratoLicenseRefreshMode.Manual, 8, TryCast(e.Argument, VelratoLicenseWork))
+        RefreshResult = VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Manual, 8, TryCast(e.Argument, VelratoLicenseWork))
         e.Result = RefreshResult
     End Sub
 
@@ -216,9 +216,9 @@ Public Class frmActivationInfo
 
         ' Fallback order: the worker result, then the field, then a made-up Error result, so
         ' result is never Nothing below.
-        Dim result = TryCast(e.Result, VelratoLicenseRefreshResult)
+        Dim result = TryCast(e.Result, SilaLicenseRefreshResult)
         If result Is Nothing Then result = RefreshResult
-        If result Is Nothing Then result = VelratoLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Error, "تعذر إكمال تحديث الاشتراك. أعد المحاولة لاحقًا؛ التفعيل الحالي محفوظ.", False, Nothing)
+        If result Is Nothing Then result = SilaLicenseRefreshResult.FromStatus(VelratoLicenseRefreshStatus.Error, "تعذر إكمال تحديث الاشتراك. أعد المحاولة لاحقًا؛ التفعيل الحالي محفوظ.", False, Nothing)
         If result.Status = VelratoLicenseRefreshStatus.Updated Then
             ' Re-snapshot so later comparisons start from the updated modules.
             oldActivaitionModule_Vaule = GlobalVariables.ActivationModule
@@ -298,7 +298,7 @@ Public Class frmActivationInfo
 
     Private Function IsConfirmedStop() As Boolean
         Dim result = VelratoActivationRuntime.LastRefreshResult
-        Return result IsNot Nothing AndAlso result.AuthorityKind = VelratoLicenseAuthorityKind.AuthoritativeStop
+        Return result IsNot Nothing AndAlso result.AuthorityKind = SilaLicenseAuthorityKind.AuthoritativeStop
     End Function
 
     Private Function StopReasonText(decision As LicenseRuntimeDecision) As String

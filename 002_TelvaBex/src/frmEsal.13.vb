@@ -380,7 +380,7 @@ OrElse Not isDebitSide AndAlso FormType_Number = 9) Then
         Dim hasEligibleControl As Boolean = VelratoPartyLinkService.EligibleControls(VelratoSubLedgerPickPolicy.ResolveFor(OBJ.SQLconn.ConnectionString, VelratoSubLedgerPickRole.General, "", ""), VelratoSubLedgerPickRole.General, "").Any(Function(control) control.ControlTreeID = selectedSide.ControlTreeID)
         Dim roots As Long() = ReceiptBookRoots(isDebitSide)
 
-        If hasEligibleControl AndAlso roots.Length > 0 AndAlso Not VelratoFinancialTxnRights.CanOverrideBookGroup(OBJ.SQLconn.ConnectionString, OBJ.ToDec(User)) Then
+        If hasEligibleControl AndAlso roots.Length > 0 AndAlso Not SilaFinancialTxnRights.CanOverrideBookGroup(OBJ.SQLconn.ConnectionString, OBJ.ToDec(User)) Then
             ' The recursive query collects the roots and all their descendants, capped at 100
             ' levels. For example, with roots {10} and account 11 under 10, control 11 gives a
             ' count of 1.

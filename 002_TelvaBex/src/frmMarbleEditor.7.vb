@@ -37,7 +37,7 @@ Partial Public Class FrmMarbleEditor
         ' WageUnit is kept until a technician is applied.
         operation.TechnicianTreeID = 0
         operation.TechnicianName = ""
-        operation.WageKind = VelratoMarbleRateKind.Value
+        operation.WageKind = SilaMarbleRateKind.Value
         operation.WageRate = 0D
         operation.ManualWageQuantity = Nothing
 
@@ -131,7 +131,7 @@ Partial Public Class FrmMarbleEditor
         If technician <= 0 Then
             operation.TechnicianTreeID = 0
             operation.TechnicianName = ""
-            operation.WageKind = VelratoMarbleRateKind.Value
+            operation.WageKind = SilaMarbleRateKind.Value
             operation.WageRate = 0D
             operation.ManualWageQuantity = Nothing
         Else
@@ -269,7 +269,7 @@ Partial Public Class FrmMarbleEditor
         If GridViewOperations.FocusedColumn Is colWageUnit Then
             Dim wageOperation As VelratoMarbleOperationDraft = FocusedOperation()
             ' The wage unit is editable only for value rates.
-            If wageOperation Is Nothing OrElse wageOperation.WageKind <> VelratoMarbleRateKind.Value Then e.Cancel = True
+            If wageOperation Is Nothing OrElse wageOperation.WageKind <> SilaMarbleRateKind.Value Then e.Cancel = True
         End If
     End Sub
 
@@ -300,7 +300,7 @@ Partial Public Class FrmMarbleEditor
             row("TechnicianTreeID") = rate.TechnicianTreeID
             row("TechnicianName") = rate.TechnicianName
             row("RateText") = If(_showWages, VelratoMarbleMath.RateText(rate.WageKind, rate.WageRate) &
-                                 If(rate.WageKind = VelratoMarbleRateKind.Percent, " من صافي المصنعية", " " & BaseCurrencyName & " / " & VelratoMarbleMath.UnitName(rate.WageUnit)), "")
+                                 If(rate.WageKind = SilaMarbleRateKind.Percent, " من صافي المصنعية", " " & BaseCurrencyName & " / " & VelratoMarbleMath.UnitName(rate.WageUnit)), "")
             table.Rows.Add(row)
         Next
         '   فني محفوظ عُطّل بعد الحفظ: النص يجمع اسمه مع لاحقة المعطل
@@ -329,7 +329,7 @@ Partial Public Class FrmMarbleEditor
         End If
         ' The hint appears only in the focused edges cell of the focused row when no edges are
         ' set.
-        If e.Column Is colEdges AndAlso operation.Edges = VelratoMarbleEdges.None AndAlso GridViewOperations.FocusedColumn Is colEdges AndAlso GridViewOperations.GetDataSourceRowIndex(GridViewOperations.FocusedRowHandle) = e.ListSourceRowIndex Then
+        If e.Column Is colEdges AndAlso operation.Edges = SilaMarbleEdges.None AndAlso GridViewOperations.FocusedColumn Is colEdges AndAlso GridViewOperations.GetDataSourceRowIndex(GridViewOperations.FocusedRowHandle) = e.ListSourceRowIndex Then
             e.DisplayText = "اضغط 1 — 8" : Return
         End If
         If e.Column Is colSalesUnit OrElse e.Column Is colTechnicianName Then
@@ -341,7 +341,7 @@ Partial Public Class FrmMarbleEditor
         End If
     End Sub
 
-    Private Function AppendOperationRow(edges As VelratoMarbleEdges) As VelratoMarbleOperationDraft
+    Private Function AppendOperationRow(edges As SilaMarbleEdges) As VelratoMarbleOperationDraft
         Dim id As New VelratoMarbleOperationDraft() With {.Edges = edges}
         _draft.Operations.Add(id)
         ' Before the grid table exists, only the draft gets the new operation.
@@ -359,7 +359,7 @@ Partial Public Class FrmMarbleEditor
         ' A row is appended only when the list is empty or the last row has a service, so there is
         ' at most one empty trailing row.
         If _draft.Operations.Count <= 0 OrElse _draft.Operations(_draft.Operations.Count - 1).ServiceItemID > 0 Then
-            AppendOperationRow(If(inheritEdges, EdgeDrawing.SelectedEdges, VelratoMarbleEdges.None))
+            AppendOperationRow(If(inheritEdges, EdgeDrawing.SelectedEdges, SilaMarbleEdges.None))
         End If
     End Sub
 
@@ -368,7 +368,7 @@ Partial Public Class FrmMarbleEditor
         If GridViewOperations.ActiveEditor IsNot Nothing Then GridViewOperations.PostEditor()
         ' The edges are captured here because EnsureTrailingRow without arguments adds a row with
         ' no edges. They are then put on the empty row.
-        Dim selectedEdges As VelratoMarbleEdges = EdgeDrawing.SelectedEdges
+        Dim selectedEdges As SilaMarbleEdges = EdgeDrawing.SelectedEdges
         EnsureTrailingRow()
         Dim operation As VelratoMarbleOperationDraft = Nothing
         If _draft.Operations.Count > 0 AndAlso _draft.Operations(_draft.Operations.Count - 1).ServiceItemID <= 0 Then operation = _draft.Operations(_draft.Operations.Count - 1)

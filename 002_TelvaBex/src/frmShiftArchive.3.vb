@@ -134,10 +134,10 @@ Partial Public Class FrmShiftArchive
         If Not dt.Columns.Contains(columnName) Then dt.Columns.Add(columnName, GetType(Decimal))
     End Sub
 
-    Private Function ColumnPlan() As SilaReportColumnPlan
+    Private Function ColumnPlan() As VelratoReportColumnPlan
         ' Attached once and reused by later searches.
         If _columnPlan Is Nothing Then
-            _columnPlan = SilaReportColumnPlan.Attach(Me, GridView1, ColumnLayoutVersion, AddressOf ArchiveColumnOrder, AddressOf ArchiveDefaultsForOldLayout, AddressOf EnforceArchiveColumnRules, AddressOf ArchivePrintWeight)
+            _columnPlan = VelratoReportColumnPlan.Attach(Me, GridView1, ColumnLayoutVersion, AddressOf ArchiveColumnOrder, AddressOf ArchiveDefaultsForOldLayout, AddressOf EnforceArchiveColumnRules, AddressOf ArchivePrintWeight)
         End If
         Return _columnPlan
     End Function

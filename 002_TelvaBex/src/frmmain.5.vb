@@ -78,12 +78,12 @@ Partial Public Class FrmMain
             AddHandler _reminderToast.OpenRequested, AddressOf ReminderOpenRequested
         End If
         _reminderToast.ConnectionString = cs
-        Dim rows As New List(Of SilaReminderItem)(round.Delivered)
+        Dim rows As New List(Of VelratoReminderItem)(round.Delivered)
         If round.Remaining > 0 Then
             ' This summary row has ReminderID 0 and ActionType "center". Opening it falls through
             ' to the alerts centre and skips the context check, the re-read and MarkRead. Its
             ' count uses invariant digits, for example 3 gives "و3".
-            rows.Add(New SilaReminderItem With {.ReminderID = 0, .SourceKind = "", .EventAt = DateTime.Now, .Title = "و" & round.Remaining.ToString(CultureInfo.InvariantCulture) & " تذكيرات أخرى", .AlertText = "تجدها في مركز التنبيهات.", .ActionType = "center"})
+            rows.Add(New VelratoReminderItem With {.ReminderID = 0, .SourceKind = "", .EventAt = DateTime.Now, .Title = "و" & round.Remaining.ToString(CultureInfo.InvariantCulture) & " تذكيرات أخرى", .AlertText = "تجدها في مركز التنبيهات.", .ActionType = "center"})
         End If
         If round.Sound Then
             Try
@@ -95,7 +95,7 @@ Partial Public Class FrmMain
         RefreshSystemAlertsBadgeAsync()
     End Sub
 
-    Private Sub ReminderOpenRequested(item As SilaReminderItem)
+    Private Sub ReminderOpenRequested(item As VelratoReminderItem)
         If item Is Nothing OrElse IsDisposed Then Return
         Try
             ' Reminders from a context other than the current one are ignored without a message.
@@ -109,7 +109,7 @@ Partial Public Class FrmMain
             End If
             If item.ReminderID > 0 Then
                 If Not SilaReminderService.IsCurrentContext(ReminderConnectionString(), item.ContextKey) Then Return
-                Dim refreshedOpen As SilaReminderItem = item
+                Dim refreshedOpen As VelratoReminderItem = item
                 ' The stored reminder is re-read and its OccurrenceToken compared with the one
                 ' shown. If it changed, the exception is caught below and shown as an error
                 ' instead of opening a stale target.
@@ -185,7 +185,7 @@ Partial Public Class FrmMain
         End Try
     End Sub
 
-    Friend Function GetWorkspacePermissionLayout() As List(Of SilaWorkspaceModuleDefinition)
+    Friend Function GetWorkspacePermissionLayout() As List(Of VelratoWorkspaceModuleDefinition)
         ' The layout may only be built on a form that is not shown and has no handle. The flag is
         ' reset in Finally even if the build throws.
         If IsHandleCreated OrElse Application.OpenForms.Cast(Of Form)().Contains(Me) Then Throw New InvalidOperationException("Permission layout requires a detached FrmMain.")
@@ -205,16 +205,16 @@ Partial Public Class FrmMain
         End Try
     End Function
 
-    Friend Function GetWorkspaceCatalogModule(moduleKey As String) As SilaWorkspaceModuleDefinition
+    Friend Function GetWorkspaceCatalogModule(moduleKey As String) As VelratoWorkspaceModuleDefinition
         If String.IsNullOrWhiteSpace(moduleKey) Then Return Nothing
         ' "Tools" is an alias for the "Settings" module, matched ignoring case.
         If String.Equals(moduleKey, "Tools", StringComparison.OrdinalIgnoreCase) Then moduleKey = "Settings"
-        Dim definition As SilaWorkspaceModuleDefinition = Nothing
+        Dim definition As VelratoWorkspaceModuleDefinition = Nothing
         If WorkspaceModules.TryGetValue(moduleKey, definition) Then Return definition
         Return Nothing
     End Function
 
-    Friend Function GetAuthorizedWorkspaceModulesSnapshot() As List(Of SilaWorkspaceModuleDefinition)
+    Friend Function GetAuthorizedWorkspaceModulesSnapshot() As List(Of VelratoWorkspaceModuleDefinition)
         Return WorkspaceModules.Values.
             Where(Function(definition) definition IsNot Nothing AndAlso definition.HasCommands AndAlso
                 definition.Authorization IsNot Nothing AndAlso definition.Authorization.ModuleAllowed).
@@ -223,7 +223,7 @@ Partial Public Class FrmMain
             ToList()
     End Function
 
-    Friend Function FindWorkspaceModuleForCommand(command As SilaWorkspaceCommandDefinition) As SilaWorkspaceModuleDefinition
+    Friend Function FindWorkspaceModuleForCommand(command As VelratoWorkspaceCommandDefinition) As VelratoWorkspaceModuleDefinition
         If command Is Nothing Then Return Nothing
         Return WorkspaceModules.Values.
             FirstOrDefault(Function(definition) definition IsNot Nothing AndAlso
@@ -239,20 +239,20 @@ Partial Public Class FrmMain
         Return CType(_workspaceCatalogAuditIssues.Clone(), String())
     End Function
 
-    Friend Function GetWorkspaceCatalogAuditResult() As SilaWorkspaceRibbonProjectionAuditResult
-        Return New SilaWorkspaceRibbonProjectionAuditResult With {
+    Friend Function GetWorkspaceCatalogAuditResult() As VelratoWorkspaceRibbonProjectionAuditResult
+        Return New VelratoWorkspaceRibbonProjectionAuditResult With {
             .MissingCommands = CType(_workspaceCatalogAuditResult.MissingCommands.Clone(), String()),
             .DuplicateCommands = CType(_workspaceCatalogAuditResult.DuplicateCommands.Clone(), String()),
             .DuplicateModuleKeys = CType(_workspaceCatalogAuditResult.DuplicateModuleKeys.Clone(), String())
         }
     End Function
 
-    Friend Sub ExecuteWorkspaceCatalogCommand(ownerForm As Form, command As SilaWorkspaceCommandDefinition)
+    Friend Sub ExecuteWorkspaceCatalogCommand(ownerForm As Form, command As VelratoWorkspaceCommandDefinition)
         ' The cached Allowed and Enabled flags are checked first. Authorization is then refreshed
         ' for the owning module and checked again before running. A command with no owning module
         ' does nothing.
         If command Is Nothing OrElse Not command.Allowed OrElse Not command.Enabled Then Return
-        Dim ownerModule As SilaWorkspaceModuleDefinition = FindWorkspaceModuleForCommand(command)
+        Dim ownerModule As VelratoWorkspaceModuleDefinition = FindWorkspaceModuleForCommand(command)
         If ownerModule IsNot Nothing Then
             Dim snapshot As SilaWorkspaceAuthorizationSnapshot = RefreshWorkspaceAuthorization(ownerModule)
             If snapshot IsNot Nothing AndAlso snapshot.IsCommandAllowed(command.Key, True) Then
@@ -274,12 +274,12 @@ Partial Public Class FrmMain
         If RibbonControl1 Is Nothing OrElse _preparingAuthenticatedPresentation Then Return
         ' The stamp changes when the session, the permission invalidation stamp or the
         ' presentation version changes. Any of these triggers a rebuild.
-        Dim buildStamp As String = SilaSessionContext.Current.CacheKey & "|" &
+        Dim buildStamp As String = VelratoSessionContext.Current.CacheKey & "|" &
             SilaPermissionEvaluator.InvalidationStamp & "|" &
             SilaWorkspaceAuthorizationService.PermissionPresentationVersion
         If SilaStartupPerformanceSwitches.CatalogOnce AndAlso
             String.Equals(_workspaceCatalogBuildStamp, buildStamp, StringComparison.Ordinal) AndAlso
-            String.Equals(_workspaceCatalogSessionKey, SilaSessionContext.Current.CacheKey, StringComparison.Ordinal) Then Return
+            String.Equals(_workspaceCatalogSessionKey, VelratoSessionContext.Current.CacheKey, StringComparison.Ordinal) Then Return
         ' Each Begin call here is paired with an End call in Finally, including the early Return
         ' when workspaceHome is Nothing.
         RibbonControl1.Manager.BeginUpdate()
@@ -290,7 +290,7 @@ Partial Public Class FrmMain
             ApplyMainNavigationEntries()
             If workspaceHome Is Nothing Then Return
 
-            Dim modules As List(Of SilaWorkspaceModuleDefinition) = BuildWorkspaceRibbonCatalog()
+            Dim modules As List(Of VelratoWorkspaceModuleDefinition) = BuildWorkspaceRibbonCatalog()
 
             WorkspaceModules.Clear()
             For Each definition In modules
@@ -311,7 +311,7 @@ Partial Public Class FrmMain
             RefreshWorkspaceLiteRibbonProjection()
             ' The stamps are stored only after a complete build, so a build that throws is retried
             ' on the next call.
-            _workspaceCatalogSessionKey = SilaSessionContext.Current.CacheKey
+            _workspaceCatalogSessionKey = VelratoSessionContext.Current.CacheKey
             _workspaceCatalogBuildStamp = buildStamp
         Finally
             EndSecurityMemo()

@@ -6,7 +6,7 @@ Imports DevExpress.Utils.Svg
 Imports DevExpress.XtraEditors
 Imports DevExpress.XtraBars
 Public NotInheritable Class VelratoWorkspaceShortcutCandidate
-    Public Property Route As VelratoWorkspaceRouteDescriptor
+    Public Property Route As SilaWorkspaceRouteDescriptor
     Public Property Caption As String = String.Empty
     Public Property Description As String = String.Empty
     Public Property SvgImage As SvgImage
@@ -137,14 +137,14 @@ Public NotInheritable Class VelratoWorkspaceShortcutSessionKey
 End Class
 
 Public NotInheritable Class VelratoWorkspaceShortcutLoadResult
-    Public Property Items As List(Of VelratoWorkspaceShortcutDefinition) = New List(Of VelratoWorkspaceShortcutDefinition)()
+    Public Property Items As List(Of SilaWorkspaceShortcutDefinition) = New List(Of SilaWorkspaceShortcutDefinition)()
     Public Property Success As Boolean
     Public Property ErrorMessage As String = String.Empty
     Public Property SessionKey As VelratoWorkspaceShortcutSessionKey
 
-    Public Shared Function Succeeded(sessionKey As VelratoWorkspaceShortcutSessionKey, items As IEnumerable(Of VelratoWorkspaceShortcutDefinition)) As VelratoWorkspaceShortcutLoadResult
+    Public Shared Function Succeeded(sessionKey As VelratoWorkspaceShortcutSessionKey, items As IEnumerable(Of SilaWorkspaceShortcutDefinition)) As VelratoWorkspaceShortcutLoadResult
         Return New VelratoWorkspaceShortcutLoadResult With {
-            .Items = If(items, Enumerable.Empty(Of VelratoWorkspaceShortcutDefinition)()).ToList(),
+            .Items = If(items, Enumerable.Empty(Of SilaWorkspaceShortcutDefinition)()).ToList(),
             .Success = True,
             .SessionKey = sessionKey
         }

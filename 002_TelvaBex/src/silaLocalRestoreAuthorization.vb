@@ -15,7 +15,7 @@ Public NotInheritable Class SilaLocalRestoreAuthorization
     Private Sub New(isAuthenticated As Func(Of Boolean), currentUser As Long)
         sessionIsAuthenticated = isAuthenticated
         userNo = currentUser
-        sessionKey = SilaSessionContext.Current.CacheKey
+        sessionKey = VelratoSessionContext.Current.CacheKey
         permissionIdentity = SilaWorkspaceAuthorizationService.CurrentPermissionIdentity()
 
         Dim localConnection = TelvaBexModule.OBJ.SQLconn
@@ -47,7 +47,7 @@ Public NotInheritable Class SilaLocalRestoreAuthorization
         End If
         If Not sessionIsAuthenticated() OrElse
            userNo <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse
-           Not String.Equals(sessionKey, SilaSessionContext.Current.CacheKey, StringComparison.Ordinal) OrElse
+           Not String.Equals(sessionKey, VelratoSessionContext.Current.CacheKey, StringComparison.Ordinal) OrElse
            Not String.Equals(permissionIdentity,
                              SilaWorkspaceAuthorizationService.CurrentPermissionIdentity(),
                              StringComparison.Ordinal) Then
