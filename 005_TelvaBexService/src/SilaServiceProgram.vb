@@ -19,7 +19,7 @@ Public NotInheritable Class SilaServiceProgram
         ' code 2.
         If String.IsNullOrWhiteSpace(installRoot) OrElse
            Not System.IO.File.Exists(System.IO.Path.Combine(installRoot, "TelvaBex.exe")) Then
-            SilaServicePaths.WriteLog("service", "BAD_INSTALL_ROOT " & If(installRoot, "<empty>"))
+            VelratoServicePaths.WriteLog("service", "BAD_INSTALL_ROOT " & If(installRoot, "<empty>"))
             If HasFlag(args, "--console") Then
                 Console.Error.WriteLine("SILA_SERVICE_BAD_INSTALL_ROOT")
             End If
@@ -36,7 +36,7 @@ Public NotInheritable Class SilaServiceProgram
     End Function
 
     Private Shared Function RunConsole(installRoot As String, once As Boolean) As Integer
-        Dim supervisor As New SilaServiceSupervisor(installRoot)
+        Dim supervisor As New VelratoServiceSupervisor(installRoot)
         If once Then
             supervisor.RunOnce(True)
             Console.WriteLine("SILA_SERVICE_ONCE_OK")
@@ -86,11 +86,11 @@ Friend NotInheritable Class SilaServiceHost
     Inherits ServiceBase
 
     Private ReadOnly _installRoot As String
-    Private _supervisor As SilaServiceSupervisor
+    Private _supervisor As VelratoServiceSupervisor
 
     Public Sub New(installRoot As String)
         _installRoot = installRoot
-        ServiceName = "SilaService"
+        ServiceName = "VelratoService"
         CanStop = True
         CanShutdown = True
         CanPauseAndContinue = False
@@ -98,7 +98,7 @@ Friend NotInheritable Class SilaServiceHost
     End Sub
 
     Protected Overrides Sub OnStart(args As String())
-        _supervisor = New SilaServiceSupervisor(_installRoot)
+        _supervisor = New VelratoServiceSupervisor(_installRoot)
         _supervisor.Start()
         ' The agent starts after the supervisor, and both stop handlers stop it first.
         ZaldaTorAgentHost.Start(_installRoot)

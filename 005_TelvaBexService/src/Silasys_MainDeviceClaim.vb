@@ -402,7 +402,7 @@ Public NotInheritable Class SilaMainDeviceClaimRepository
                                      fingerprint As String,
                                      mode As String,
                                      Optional workersJson As String = Nothing,
-                                     Optional licenseKind As String = Nothing) As SilaMainDeviceHeartbeatResult
+                                     Optional licenseKind As String = Nothing) As VelratoMainDeviceHeartbeatResult
         Try
             Using connection = New SqlConnection(companyConnectionString)
                 connection.Open()
@@ -442,20 +442,20 @@ Public NotInheritable Class SilaMainDeviceClaimRepository
                            CType(Clip(licenseKind, 16), Object), DBNull.Value)
                     Select Case Convert.ToInt32(command.ExecuteScalar())
                         Case 0
-                            Return SilaMainDeviceHeartbeatResult.Renewed
+                            Return VelratoMainDeviceHeartbeatResult.Renewed
                         Case 2
-                            Return SilaMainDeviceHeartbeatResult.Yielded
+                            Return VelratoMainDeviceHeartbeatResult.Yielded
                         Case -1
-                            Return SilaMainDeviceHeartbeatResult.Unavailable
+                            Return VelratoMainDeviceHeartbeatResult.Unavailable
                         Case Else
-                            Return SilaMainDeviceHeartbeatResult.Lost
+                            Return VelratoMainDeviceHeartbeatResult.Lost
                     End Select
                 End Using
             End Using
         Catch ex As SqlException
-            Return SilaMainDeviceHeartbeatResult.Unavailable
+            Return VelratoMainDeviceHeartbeatResult.Unavailable
         Catch ex As InvalidOperationException
-            Return SilaMainDeviceHeartbeatResult.Unavailable
+            Return VelratoMainDeviceHeartbeatResult.Unavailable
         End Try
     End Function
 

@@ -74,8 +74,8 @@ Friend NotInheritable Class VelratoServiceSupervisor
         SyncLock _gate
             For Each database In _owned.ToList()
                 Try
-                    VelratoMainDeviceClaimRepository.Release(config.CompanyConnectionString(database),
-                                                          VelratoMainDeviceIdentity.Fingerprint,
+                    SilaMainDeviceClaimRepository.Release(config.CompanyConnectionString(database),
+                                                          SilaMainDeviceIdentity.Fingerprint,
                                                           "service")
                 Catch
                 End Try
@@ -239,8 +239,8 @@ Friend NotInheritable Class VelratoServiceSupervisor
         For Each database In databases
             Try
                 If config IsNot Nothing Then
-                    VelratoMainDeviceClaimRepository.Release(config.CompanyConnectionString(database),
-                                                          VelratoMainDeviceIdentity.Fingerprint,
+                    SilaMainDeviceClaimRepository.Release(config.CompanyConnectionString(database),
+                                                          SilaMainDeviceIdentity.Fingerprint,
                                                           "service")
                 End If
             Catch
@@ -454,7 +454,7 @@ Friend NotInheritable Class VelratoServiceSupervisor
     End Function
 
     Private Function ClaimOrRenew(cs As String, database As String) As Boolean
-        Dim fingerprint = VelratoMainDeviceIdentity.Fingerprint
+        Dim fingerprint = SilaMainDeviceIdentity.Fingerprint
         Dim owned As Boolean
         SyncLock _gate
             owned = _owned.Contains(database)
@@ -462,7 +462,7 @@ Friend NotInheritable Class VelratoServiceSupervisor
 
         Try
             If owned Then
-                Select Case VelratoMainDeviceClaimRepository.Heartbeat(cs, fingerprint, "service", Nothing, Nothing)
+                Select Case SilaMainDeviceClaimRepository.Heartbeat(cs, fingerprint, "service", Nothing, Nothing)
                     Case VelratoMainDeviceHeartbeatResult.Renewed
                         SyncLock _gate
                             ' A successful renewal clears any earlier error for the company.
@@ -486,9 +486,9 @@ Friend NotInheritable Class VelratoServiceSupervisor
                 Return False
             End If
 
-            If VelratoMainDeviceClaimRepository.TryClaim(cs,
+            If SilaMainDeviceClaimRepository.TryClaim(cs,
                                                       fingerprint,
-                                                      VelratoMainDeviceIdentity.MachineName,
+                                                      SilaMainDeviceIdentity.MachineName,
                                                       "service",
                                                       _version) Then
                 SyncLock _gate
@@ -677,13 +677,13 @@ Friend NotInheritable Class VelratoServiceSupervisor
         Dim cs = config.CompanyConnectionString(database)
         Try
             ' Only the device that holds the main-device claim backs up.
-            Dim claim = VelratoMainDeviceClaimRepository.Read(cs)
+            Dim claim = SilaMainDeviceClaimRepository.Read(cs)
             ' Without the claim nothing is published, so the status left by the owning device is
             ' not overwritten.
-            If Not VelratoMainDeviceClaimPolicy.IsOwnedBy(claim, VelratoMainDeviceIdentity.Fingerprint) Then Return
+            If Not SilaMainDeviceClaimPolicy.IsOwnedBy(claim, SilaMainDeviceIdentity.Fingerprint) Then Return
 
             ' Trial or free licenses get no automatic backup.
-            If Not VelratoMainDeviceClaimPolicy.BackupAllowed(claim.LicenseKind) Then
+            If Not SilaMainDeviceClaimPolicy.BackupAllowed(claim.LicenseKind) Then
                 ' An empty license kind means the license is still unconfirmed, as opposed to
                 ' trial or free.
                 status.LastBackupState = If(String.IsNullOrEmpty(claim.LicenseKind),
@@ -743,7 +743,7 @@ Friend NotInheritable Class VelratoServiceSupervisor
         Try
             Dim detail = status.LastBackupState &
                 If(String.IsNullOrEmpty(status.SecondCopyState), String.Empty, " — " & status.SecondCopyState)
-            VelratoMainDeviceClaimRepository.RecordBackup(cs, VelratoMainDeviceIdentity.Fingerprint, successUtc, detail)
+            SilaMainDeviceClaimRepository.RecordBackup(cs, SilaMainDeviceIdentity.Fingerprint, successUtc, detail)
         Catch
         End Try
     End Sub
