@@ -408,14 +408,14 @@ Public NotInheritable Class VelratoServiceBranchPolicy
 
     ''' Picks which of the three roles a service-backed device plays given the
     ''' service flags. A branch-only device without a local copy of the main
-    ''' company gets DecentralizedNoLocalCopy.
+    ''' company gets Idle.
     Public Shared Function RoleFor(ByVal branchOnly As Boolean, _
         ByVal hasLocalCopy As Boolean) As VelratoServiceCompanyRole
         ' A device that is not branch-only is always Ordinary, whether or not it has a local copy.
         If Not branchOnly Then Return VelratoServiceCompanyRole.Ordinary
         Return If(hasLocalCopy, _
-            VelratoServiceCompanyRole.DecentralizedWithLocalCopy, _
-            VelratoServiceCompanyRole.DecentralizedNoLocalCopy)
+            VelratoServiceCompanyRole.LocalCopyOnly, _
+            VelratoServiceCompanyRole.Idle)
     End Function
 
     ''' Whether --branch-only stays in effect after a configure. A former

@@ -143,7 +143,7 @@ Public NotInheritable Class VelratoBackupPolicy
         ' The window includes today: KeepDays 7 on day 10 keeps dailies from day 4 at 00:00.
         Dim dailyWindowStart As Date = nowLocal.Date.AddDays(-(keepDaysCount - 1))
         ' The first day of the month 11 months back. Dailies before it lose monthly protection.
-        Dim monthlyWindowStart As Date = New Date(nowLocal.Year, nowLocal.Month, 1).AddMonths(-(MonthlyKeepMonths - 1))
+        Dim monthlyWindowStart As Date = New Date(nowLocal.Year, nowLocal.Month, 1).AddMonths(-(VelratoBackupSchedule.MonthlyKeepMonths - 1))
 
         ' آخر نسخة يومية من كل شهر تبقى.
         Dim keptByMonth As New HashSet(Of VelratoBackupFile)(

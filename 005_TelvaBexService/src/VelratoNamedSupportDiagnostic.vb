@@ -57,7 +57,7 @@ Public NotInheritable Class VelratoNamedSupportDiagnostic
         Try
             Dim watch = Stopwatch.StartNew()
             Using stream As New FileStream(LoadedAssembly.Location, FileMode.Open, FileAccess.Read, FileShare.Read)
-                Using sha256 = SHA256.Create()
+                Using sha256 = System.Security.Cryptography.SHA256.Create()
                     ' Critical for diagnostic safety: refuse stale or oversized disk bytes before the
                     ' background identity nominates a loaded module.
                     If stream.Length > 67108864 Then Return

@@ -49,7 +49,7 @@ Partial Friend NotInheritable Class VelratoProgramFileIdentity
                 If mvid = Guid.Empty OrElse fileVersion Is Nothing OrElse
                         Not Regex.IsMatch(fileVersion, "\A[0-9]{1,9}(\.[0-9]{1,9}){3}\z") Then Return Nothing
                 Dim identity As New VelratoProgramFileIdentity() With {.ModuleVersionId = mvid, .FileVersion = fileVersion}
-                Using sha As SHA256 = SHA256.Create()
+                Using sha As SHA256 = System.Security.Cryptography.SHA256.Create()
                     ' The hash covers the same bytes that the size check validated.
                     identity.Sha256 = ZaldaTorCommandVerifier.HexUpper(sha.ComputeHash(bytes))
                 End Using
