@@ -55,7 +55,10 @@ Partial Public NotInheritable Class VelratoBranchProfileStore
             info.SetAccessControl(security)
         Catch ex As Exception When TypeOf ex Is UnauthorizedAccessException OrElse
                                    TypeOf ex Is IOException OrElse
-                                   TypeOf ex Is InvalidOperationException
+                                   TypeOf ex Is InvalidOperationException OrElse
+                                   TypeOf ex Is NotImplementedException OrElse
+                                   TypeOf ex Is NotSupportedException
+            ' Mono has no Windows ACLs or account SIDs; the folder then keeps its own rights.
             Trace.WriteLine("Branch profile folder ACL: " & ex.GetType().Name)
         End Try
     End Sub
