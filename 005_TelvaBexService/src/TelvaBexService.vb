@@ -12,7 +12,7 @@ Public NotInheritable Class VelratoServicePaths
     Public Const ServiceName As String = "VelratoService"
     Public Const DisplayName As String = "خدمات سيلا"
     Public Const Description As String = "تشغّل خدمات سيلا على الجهاز الرئيسي (سيلا ويب، المتجر، سيلا AI، واتساب، أجهزة المختبر، النسخ الاحتياطي، والمعالجة الثقيلة للأجهزة الفرعية) عند تشغيل الجهاز حتى لو كان البرنامج مغلقًا."
-    Public Const ChildFlag As String = "--velrato-service-company"
+    Public Const ChildFlag As String = "--sila-service-company"
     Public Const WithOffsiteFlag As String = "--with-offsite"
     Public Const LocalCopyOnlyFlag As String = "--local-copy-only"
     Public Const BranchOnlyOption As String = "--branch-only"
@@ -408,14 +408,14 @@ Public NotInheritable Class VelratoServiceBranchPolicy
 
     ''' Picks which of the three roles a service-backed device plays given the
     ''' service flags. A branch-only device without a local copy of the main
-    ''' company gets DecentralizedNoLocalCopy.
+    ''' company gets Idle.
     Public Shared Function RoleFor(ByVal branchOnly As Boolean, _
         ByVal hasLocalCopy As Boolean) As VelratoServiceCompanyRole
         ' A device that is not branch-only is always Ordinary, whether or not it has a local copy.
         If Not branchOnly Then Return VelratoServiceCompanyRole.Ordinary
         Return If(hasLocalCopy, _
-            VelratoServiceCompanyRole.DecentralizedWithLocalCopy, _
-            VelratoServiceCompanyRole.DecentralizedNoLocalCopy)
+            VelratoServiceCompanyRole.LocalCopyOnly, _
+            VelratoServiceCompanyRole.Idle)
     End Function
 
     ''' Whether --branch-only stays in effect after a configure. A former
