@@ -16,7 +16,7 @@ Imports DevExpress.XtraSplashScreen
 Imports Newtonsoft.Json
 Imports PrivaFen
 Imports ZaldaTor.Core
-Imports TelvaBex.SilaModule
+Imports TelvaBex.TelvaBexModule
 Imports Tesseract
 
 Partial Public Class FrmItemJardMemo

@@ -7,7 +7,7 @@ Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraGrid.Views.Grid
 Imports DevExpress.XtraSplashScreen
 Imports DevExpress.XtraTab
-Imports MedicalClinicalSql
+Imports TelvaBex.MedicalClinicalSql
 Imports Newtonsoft.Json.Linq
 Imports System.Data.SqlClient
 Imports System.Threading

@@ -5,7 +5,7 @@ Imports DevExpress.XtraGrid.Columns
 Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraGrid.Views.Grid
 Imports Zaldator
-Imports TelvaBex.SilaMarbleMath
+Imports TelvaBex.VelratoMarbleMath
 
 Partial Public Class FrmMarbleCatalog
     Inherits XtraForm

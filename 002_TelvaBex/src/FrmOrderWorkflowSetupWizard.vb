@@ -4,7 +4,7 @@ Imports DevExpress.XtraGrid.Columns
 Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraTab
 
-Imports TelvaBex.SilaOrderWorkflowSetupService
+Imports TelvaBex.VelratoOrderWorkflowSetupService
 
 Partial Public Class FrmOrderWorkflowSetupWizard
 

@@ -1,5 +1,5 @@
 Imports DevExpress.XtraEditors
-Imports TelvaBex.SilaNumberFormat
+Imports TelvaBex.VelratoNumberFormat
 
 Partial Public Class FrmShiftAnalysis
     Inherits DevExpress.XtraEditors.XtraForm

@@ -1,7 +1,7 @@
 Imports DevExpress.XtraGrid
 Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraGrid.Views.Grid
-Imports TelvaBex.VelratoWhatsAppCenterPresenter
+Imports TelvaBex.SilaWhatsAppCenterPresenter
 
 Partial Public Class FrmWhatsAppCenter
     Inherits DevExpress.XtraEditors.XtraForm

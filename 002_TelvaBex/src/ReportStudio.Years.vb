@@ -1,6 +1,6 @@
 Imports System.Threading
 Imports Newtonsoft.Json.Linq
-Imports TelvaBex.SilaReportDefinition
+Imports TelvaBex.VelratoReportDefinition
 
 Friend NotInheritable Class SilaReportStudioYears
 

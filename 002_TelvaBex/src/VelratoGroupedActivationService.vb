@@ -5,7 +5,7 @@ Imports System
 Imports System.Collections.Generic
 Imports System.Data
 Imports System.Data.SqlClient
-Imports TelvaBex.VelratoGroupedProtocol
+Imports TelvaBex.SilaGroupedProtocol
 
 ''' <summary>
 ''' Sole owner of grouped license stored-procedure names and bindings.

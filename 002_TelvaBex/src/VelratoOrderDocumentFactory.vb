@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Globalization
 Imports System.Text.RegularExpressions
-Imports TelvaBex.VelratoOrderWorkflowSql
+Imports TelvaBex.SilaOrderWorkflowSql
 
 ''' <summary>
 ''' مصنع المستندات التابعة لأمر:

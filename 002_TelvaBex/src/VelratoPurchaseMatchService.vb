@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Globalization
 Imports System.Text.RegularExpressions
-Imports TelvaBex.VelratoOrderWorkflowSql
+Imports TelvaBex.SilaOrderWorkflowSql
 
 ''' <summary>
 ''' مطابقة فاتورة الشراء لأمر الشراء واستلامه: فروق السعر لكل بند،

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports System.Text.RegularExpressions
-Imports TelvaBex.VelratoBusinessRules
+Imports TelvaBex.SilaBusinessRules
 
 ''' <summary>
 ''' Resolves a requested invoice kind or receipt book type to one printable sheet from TblSheet, or

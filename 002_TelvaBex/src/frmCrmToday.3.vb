@@ -2,7 +2,7 @@ Imports DevExpress.XtraBars.Navigation
 Imports DevExpress.XtraEditors
 Imports DevExpress.XtraGrid.Views.Base
 Imports DevExpress.XtraTab
-Imports TelvaBex.SilaCrmUi
+Imports TelvaBex.VelratoCrmUi
 
 Partial Public Class FrmCrmToday
     Inherits DevExpress.XtraEditors.XtraForm
