@@ -40,13 +40,17 @@ namespace Bunifu.Framework.UI
         {
             if (_target == null || _radius <= 0 || _target.Width <= 0 || _target.Height <= 0) return;
             int d = _radius * 2;
-            var path = new GraphicsPath();
-            path.AddArc(0, 0, d, d, 180, 90);
-            path.AddArc(_target.Width - d, 0, d, d, 270, 90);
-            path.AddArc(_target.Width - d, _target.Height - d, d, d, 0, 90);
-            path.AddArc(0, _target.Height - d, d, d, 90, 90);
-            path.CloseFigure();
-            _target.Region = new Region(path);
+            using (var path = new GraphicsPath())
+            {
+                path.AddArc(0, 0, d, d, 180, 90);
+                path.AddArc(_target.Width - d, 0, d, d, 270, 90);
+                path.AddArc(_target.Width - d, _target.Height - d, d, d, 0, 90);
+                path.AddArc(0, _target.Height - d, d, d, 90, 90);
+                path.CloseFigure();
+                var old = _target.Region;
+                _target.Region = new Region(path);
+                old?.Dispose();
+            }
         }
     }
 }
