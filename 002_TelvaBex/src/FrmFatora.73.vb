@@ -13,7 +13,6 @@ Imports DevExpress.XtraRichEdit
 Imports DevExpress.XtraRichEdit.API.Native
 Imports CalbeRo
 Imports Telegram.Bot
-Imports Telegram.Bot.Types
 Partial Public Class FrmFatora
 
 #Region "أمر الشراء — شريط دورة الأمر (إجرائي فقط) — سلامير أعلى الفاتورة"

@@ -20,7 +20,6 @@ Imports Newtonsoft.Json
 Imports Renci.SshNet
 Imports ZaldaTor.Core
 Imports Telegram.Bot
-Imports Telegram.Bot.Types
 Imports TwainDotNet
 Imports TwainDotNet.TwainNative
 Imports TwainDotNet.Win32
