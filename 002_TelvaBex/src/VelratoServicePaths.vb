@@ -13,7 +13,7 @@ Public NotInheritable Class VelratoServicePaths
     Public Const Description As String =
         "تشغّل خدمات سيلا على الجهاز الرئيسي (سيلا ويب، المتجر، سيلا AI، واتساب، أجهزة المختبر، النسخ الاحتياطي، والمعالجة الثقيلة للأجهزة الفرعية) عند تشغيل الجهاز حتى لو كان البرنامج مغلقًا."
 
-    Public Const ChildFlag As String = "--velrato-service-company"
+    Public Const ChildFlag As String = "--sila-service-company"
     Public Const WithOffsiteFlag As String = "--with-offsite"
     Public Const LocalCopyOnlyFlag As String = "--local-copy-only"
     Public Const BranchOnlyOption As String = "--branch-only"

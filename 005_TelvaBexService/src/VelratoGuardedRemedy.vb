@@ -539,7 +539,7 @@ Public NotInheritable Class VelratoGuardedRemedy
 
     Public Shared ReadOnly Property RecipeIds As String()
         Get
-            Return New String() {"restart-velrato-service", "restart-velrato-web"}
+            Return New String() {"restart-sila-service", "restart-sila-web"}
         End Get
     End Property
 
@@ -549,12 +549,12 @@ Public NotInheritable Class VelratoGuardedRemedy
         ' case and surrounding spaces.
         Dim id = (If(payload.StringValue("id"), "")).Trim().ToLowerInvariant()
         Select Case id
-            Case "restart-velrato-service"
+            Case "restart-sila-service"
                 ' The caller picks only a recipe id. The service name is fixed here, and no
                 ' payload field reaches the restart.
                 Return ZaldaTorCommandExecutorCore.ExecuteRestartService(context,
                     ZaldaTorCommandPayload.Parse("{""service"":""VelratoService""}"))
-            Case "restart-velrato-web"
+            Case "restart-sila-web"
                 Return ZaldaTorCommandExecutorCore.ExecuteRestartService(context,
                     ZaldaTorCommandPayload.Parse("{""service"":""VelratoWebApi""}"))
             Case Else
