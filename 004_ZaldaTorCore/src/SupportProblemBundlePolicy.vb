@@ -98,8 +98,8 @@ Public NotInheritable Class SupportProblemBundlePolicy
                         Dim attachmentBytes = ReadBounded(attachmentEntry, 10485760L)
                         If Not String.Equals(SupportAttachmentPolicy.ComputeSha256Hex(attachmentBytes), file.Sha256, StringComparison.OrdinalIgnoreCase) Then Return Invalid()
                         ' Only .wav attachments are validated as voice messages. Every other
-                        ' extension goes through with kind None.
-                        Dim kind = If(String.Equals(extension, ".wav", StringComparison.OrdinalIgnoreCase), SupportAttachmentKind.VoiceMessage, SupportAttachmentKind.None)
+                        ' extension goes through with kind Other.
+                        Dim kind = If(String.Equals(extension, ".wav", StringComparison.OrdinalIgnoreCase), SupportAttachmentKind.VoiceMessage, SupportAttachmentKind.Other)
                         Dim attachmentValidation = SupportAttachmentPolicy.Validate(New SupportAttachmentInput With {.FileName = file.OriginalName, .Content = attachmentBytes, .Kind = kind}, 0, 0L)
                         If Not attachmentValidation.IsValid Then Return Invalid()
                     Next

@@ -143,14 +143,13 @@ Public NotInheritable Class SupportConversationPerspectiveMapper
         End If
 
         Select Case item.ActorType
-            Case SupportActorType.Support
+            Case SupportActorType.Technician, SupportActorType.Manager
                 ' Support messages are on the left for customers and on the right for staff.
                 Dim otherSide = If(perspective = SupportConversationPerspective.Customer,
                                   SupportConversationSide.Left,
                                   SupportConversationSide.Right)
                 Return OnSide(otherSide)
-            ' Accepted support is placed on the customer's side, opposite to plain support.
-            Case SupportActorType.Customer, SupportActorType.AcceptedSupport
+            Case SupportActorType.Client
                 Dim ownSide = If(perspective = SupportConversationPerspective.Customer,
                                 SupportConversationSide.Right,
                                 SupportConversationSide.Left)

@@ -1,0 +1,43 @@
+Imports System.Text
+Imports ZaldaTor.Core
+
+Public Class SupportPolicyTests
+    <Fact>
+    Public Sub WorkflowFollowsTheTicketLifecycle()
+        Assert.True(SupportWorkflowPolicy.CanTransition(SupportTicketStatus.NewTicket, SupportTicketStatus.Assigned))
+        Assert.True(SupportWorkflowPolicy.CanTransition(SupportTicketStatus.ResolvedAwaitingCustomer, SupportTicketStatus.Disputed))
+        Assert.False(SupportWorkflowPolicy.CanTransition(SupportTicketStatus.ResolvedAwaitingCustomer, SupportTicketStatus.Cancelled))
+        Assert.False(SupportWorkflowPolicy.CanTransition(SupportTicketStatus.Closed, SupportTicketStatus.InProgress))
+        Assert.True(SupportWorkflowPolicy.CanAcceptConversation(" inprogress "))
+        Assert.False(SupportWorkflowPolicy.CanAcceptConversation("Closed"))
+    End Sub
+
+    <Fact>
+    Public Sub QuoteNeedsAmountCurrencyAndDescription()
+        Dim quote As New SupportCommercialActionInput With {.Mode = SupportCommercialMode.QuoteApproval, .Amount = 10D, .Currency = "USD"}
+        Assert.Equal("Quote description is required.", SupportWorkflowPolicy.ValidateCommercialAction(quote).ErrorMessage)
+        quote.Description = "Repair"
+        Assert.True(SupportWorkflowPolicy.ValidateCommercialAction(quote).IsValid)
+    End Sub
+
+    <Fact>
+    Public Sub AttachmentPolicyAcceptsMatchingContentOnly()
+        Dim text = Encoding.UTF8.GetBytes("log line" & vbCrLf)
+        Assert.True(SupportAttachmentPolicy.Validate(New SupportAttachmentInput With {.FileName = "log.txt", .Content = text}, 0, 0L).IsValid)
+        Assert.Equal("Attachment content does not match its declared file type.",
+                     SupportAttachmentPolicy.Validate(New SupportAttachmentInput With {.FileName = "shot.png", .Content = text}, 0, 0L).ErrorMessage)
+        Assert.Equal("Executable and macro attachments are not allowed.",
+                     SupportAttachmentPolicy.Validate(New SupportAttachmentInput With {.FileName = "run.exe", .Content = text}, 0, 0L).ErrorMessage)
+    End Sub
+
+    <Fact>
+    Public Sub AttachmentPolicyEnforcesCountAndTotalLimits()
+        Dim pdf = Encoding.ASCII.GetBytes("%PDF-1.4")
+        Dim input As New SupportAttachmentInput With {.FileName = "a.pdf", .Content = pdf}
+        Assert.False(SupportAttachmentPolicy.Validate(input, SupportAttachmentPolicy.MaximumAttachmentCount, 0L).IsValid)
+        Assert.False(SupportAttachmentPolicy.Validate(input, 0, SupportAttachmentPolicy.MaximumTotalBytes - 4L).IsValid)
+        Assert.True(SupportAttachmentPolicy.Validate(input, 0, SupportAttachmentPolicy.MaximumTotalBytes - pdf.Length).IsValid)
+        Dim voice As New SupportAttachmentInput With {.FileName = "a.mp3", .Content = pdf, .Kind = SupportAttachmentKind.VoiceMessage}
+        Assert.Equal("Voice messages must use the WAV format.", SupportAttachmentPolicy.Validate(voice, 0, 0L).ErrorMessage)
+    End Sub
+End Class
