@@ -15,5 +15,4 @@ Public Class SecRefTests
         Assert.False(Sec_Ref.validate.IsValid)
         Assert.False(Sec_Ref.validate.Features(0))
     End Sub
-
 End Class
