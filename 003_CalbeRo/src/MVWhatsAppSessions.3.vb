@@ -19,7 +19,7 @@ Partial Public Class MVWhatsAppSessions
                 Throw New MVWhatsAppException("Falta ApiKey de la sesión para consultar Status.")
             End If
 
-            Dim resp As HttpResponseMessage = Await _wasenderClient.GetAsync("/Sessions/Status", S.ApiKey)
+            Dim resp As HttpResponseMessage = Await _wasenderClient.GetWithTokenAsync("/Sessions/Status", S.ApiKey)
             ' Read before the status check so a failed reply's body can go into the API exception.
             Dim body As String = Await resp.Content.ReadAsStringAsync()
 

@@ -19,7 +19,7 @@ Partial Public Class MVWhatsAppSessions
             If String.IsNullOrWhiteSpace(session.ApiKey) Then
                 Throw New MVWhatsAppException("ApiKey is empty")
             End If
-            Dim response As HttpResponseMessage = Await _wasenderClient.GetAsync("/api/sessions/userinfo", session.ApiKey)
+            Dim response As HttpResponseMessage = Await _wasenderClient.GetWithTokenAsync("/api/sessions/userinfo", session.ApiKey)
             ' The body is read before the status check so a failed call can still pass the
             ' server's text into the exception.
             Dim responseText As String = Await response.Content.ReadAsStringAsync()
@@ -33,7 +33,7 @@ Partial Public Class MVWhatsAppSessions
             End If
             ' A success HTTP status can still carry a failure flag in the body.
             If Not userInfoResponse.Success Then
-                Throw New MVWhatsAppException(BuildErrorMessage(userInfoResponse.Message, "MVWhatsAppSessions.GetUserInfoAsync"))
+                Throw New MVWhatsAppException(GetMessageOrDefault(userInfoResponse.Message, "MVWhatsAppSessions.GetUserInfoAsync"))
             End If
             If userInfoResponse.Data Is Nothing Then
                 Throw New MVWhatsAppException("Server response has no data (GetUserInfo)")

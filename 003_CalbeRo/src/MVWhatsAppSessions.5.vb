@@ -65,7 +65,7 @@ Partial Public Class MVWhatsAppSessions
         ValidateSessionId(sessionId)
 
         Try
-            Dim response As HttpResponseMessage = Await _wasenderClient.PostAsync(WHATSAPP_CONVERT_ADMIN_SESSIONS & sessionId.ToString() & "/regenerate-key", "{}")
+            Dim response As HttpResponseMessage = Await _wasenderClient.PostStringAsync(WHATSAPP_CONVERT_ADMIN_SESSIONS & sessionId.ToString() & "/regenerate-key", "{}")
             Dim strContent As String = Await response.Content.ReadAsStringAsync()
 
             If Not response.IsSuccessStatusCode Then

@@ -30,7 +30,7 @@ Partial Public Class MVWhatsAppSessions
             End If
 
             If Not mvSessionResponse.Success Then
-                Throw New MVWhatsAppException(BuildApiErrorMessage(mvSessionResponse.Message, "CalbeRo Session API Error"))
+                Throw New MVWhatsAppException(GetMessageOrDefault(mvSessionResponse.Message, "CalbeRo Session API Error"))
             End If
 
             Dim session = mvSessionResponse.Data
@@ -86,7 +86,7 @@ Partial Public Class MVWhatsAppSessions
             End If
 
             If Not mvSessionsResponse.Success Then
-                Throw New MVWhatsAppException(BuildApiErrorMessage(mvSessionsResponse.Message, "CalbeRo Session API Error"))
+                Throw New MVWhatsAppException(GetMessageOrDefault(mvSessionsResponse.Message, "CalbeRo Session API Error"))
             End If
 
             ' A successful reply without Data yields an empty list, so callers never receive

@@ -22,7 +22,7 @@ Partial Public Class MVWhatsAppSessions
             If respData Is Nothing OrElse respData.Data Is Nothing Then
                 Throw New MVWhatsAppException("No session data was returned.")
             ElseIf Not respData.Success Then
-                Throw New MVWhatsAppException(ApiFaild(respData.Message, "Request failed"))
+                Throw New MVWhatsAppException(GetMessageOrDefault(respData.Message, "Request failed"))
             Else
                 Return respData.Data
             End If
@@ -48,7 +48,7 @@ Partial Public Class MVWhatsAppSessions
         Try
             argsList = BuildOptionsPayload(options)
             Dim json As String = JsonConvert.SerializeObject(argsList)
-            resp = Await _wasenderClient.PostAsync("/session", json)
+            resp = Await _wasenderClient.PostStringAsync("/session", json)
             respText = Await resp.Content.ReadAsStringAsync
             If (Not resp.IsSuccessStatusCode) Then
                 Throw CreateApiException(NameOf(CreateAsync), resp, respText)
@@ -57,7 +57,7 @@ Partial Public Class MVWhatsAppSessions
             If respData Is Nothing OrElse respData.Data Is Nothing Then
                 Throw New MVWhatsAppException("No session data was returned.")
             ElseIf Not respData.Success Then
-                Throw New MVWhatsAppException(ApiFaild(respData.Message, "Request failed"))
+                Throw New MVWhatsAppException(GetMessageOrDefault(respData.Message, "Request failed"))
             Else
                 Return respData.Data
             End If

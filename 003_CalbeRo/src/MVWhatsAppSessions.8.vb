@@ -21,7 +21,7 @@ Partial Public Class MVWhatsAppSessions
             Dim jsonData = JsonConvert.SerializeObject(updateData)
 
             ' Send the request
-            Dim response As HttpResponseMessage = Await _wasenderClient.PutAsync("/sessions/" & sessionId.ToString(), jsonData)
+            Dim response As HttpResponseMessage = Await _wasenderClient.PutStringAsync("/sessions/" & sessionId.ToString(), jsonData)
             ' The body is read before the status check so that error replies can pass their
             ' content to CreateApiException.
             Dim responseJson = Await response.Content.ReadAsStringAsync()
@@ -41,7 +41,7 @@ Partial Public Class MVWhatsAppSessions
             End If
 
             If Not sessionResponse.Success Then
-                Throw New MVWhatsAppException(GetErrorMessage(sessionResponse.Message, "Failed to update session"))
+                Throw New MVWhatsAppException(GetMessageOrDefault(sessionResponse.Message, "Failed to update session"))
             End If
 
             Return sessionResponse.Data
@@ -72,7 +72,7 @@ Partial Public Class MVWhatsAppSessions
             End If
 
             ' Remove from cache
-            _sessionStore.Remove(sessionId)
+            _sessionStore.Delete(sessionId)
         Catch ex As MVWhatsAppException
             Throw
         Catch ex As Exception

@@ -14,7 +14,7 @@ Partial Public Class MVWhatsAppSessions
         ' Validation runs outside the Try, so whatever it throws reaches the caller unwrapped.
         ValidateSessionId(sessionId)
         Try
-            Dim response As HttpResponseMessage = Await _wasenderClient.GetAsync(
+            Dim response As HttpResponseMessage = Await _wasenderClient.GetWithTokenAsync(
                 "v1/connect" & sessionId.ToString & "tenant_id", "&deep=""")
 
             ' The body is read before the status check so the API's reply text can go into the
@@ -55,7 +55,7 @@ Partial Public Class MVWhatsAppSessions
     Public Async Function DisconnectAsync(sessionId As Integer) As Task
         ValidateSessionId(sessionId)
         Try
-            Dim response As HttpResponseMessage = Await _wasenderClient.GetAsync(
+            Dim response As HttpResponseMessage = Await _wasenderClient.GetWithTokenAsync(
                 "v1/disconnect" & sessionId.ToString & "tenant_id", "&deep=""")
 
             ' On success the body is ignored.

@@ -2,6 +2,11 @@ Imports System.Net.Http
 Imports SessionStorage
 
 Partial Public Class MVWhatsAppSessions
+    Private Const GET_SESSION_ENDPOINT As String = "/session/"
+    Private Const GET_SESSIONS_ENDPOINT As String = "/sessions"
+    Private Const WHATSAPP_CONVERT_ADMIN_SESSIONS As String = "/sessions/"
+    Private Const STATUS_ACTIVE As String = "ACTIVE"
+
     Private ReadOnly _wasenderClient As MVWasenderClient
     Private ReadOnly _sessionStore As New SessionStore()
 
@@ -136,6 +141,14 @@ Partial Public Class MVWhatsAppSessions
         ' body.
         Return New MVWhatsAppException(message & " The HTTP status was " &
                                     CInt(response.StatusCode).ToString() & ". " & body)
+    End Function
+
+    ''' <summary>
+    ''' The server's message, or the fallback when it is blank.
+    ''' </summary>
+    Private Function GetMessageOrDefault(ByVal message As String, ByVal fallback As String) As String
+        If String.IsNullOrWhiteSpace(message) Then Return fallback
+        Return message
     End Function
 
     ''' <summary>

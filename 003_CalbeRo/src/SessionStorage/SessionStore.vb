@@ -253,6 +253,14 @@ Friend Class SessionStore
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Removes the current session, the one LoadFirst returns; nothing happens when there is none.
+    ''' </summary>
+    Public Sub DeleteCurrent()
+        Dim current = LoadFirst()
+        If current IsNot Nothing Then Delete(current.Id)
+    End Sub
+
     ' ----------------------------------------------------
     ' CLEAR
     ' ----------------------------------------------------
