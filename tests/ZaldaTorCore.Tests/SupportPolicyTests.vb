@@ -40,4 +40,12 @@ Public Class SupportPolicyTests
         Dim voice As New SupportAttachmentInput With {.FileName = "a.mp3", .Content = pdf, .Kind = SupportAttachmentKind.VoiceMessage}
         Assert.Equal("Voice messages must use the WAV format.", SupportAttachmentPolicy.Validate(voice, 0, 0L).ErrorMessage)
     End Sub
+
+    <Fact>
+    Public Sub ConversationPlacesClientAndStaffOnOppositeSides()
+        Dim customer = SupportConversationPerspective.Customer
+        Assert.Equal(SupportConversationSide.Right, SupportConversationPerspectiveMapper.Resolve(New SupportConversationItem With {.ActorType = SupportActorType.Client}, customer).Side)
+        Assert.Equal(SupportConversationSide.Left, SupportConversationPerspectiveMapper.Resolve(New SupportConversationItem With {.ActorType = SupportActorType.Technician}, customer).Side)
+        Assert.False(SupportConversationPerspectiveMapper.Resolve(New SupportConversationItem With {.Kind = SupportConversationKind.InternalNote}, customer).IsVisible)
+    End Sub
 End Class
