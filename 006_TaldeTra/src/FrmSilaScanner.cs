@@ -11,7 +11,7 @@ namespace TaldeTra
     public partial class FrmSilaScanner : Form
     {
         /// <summary>
-        /// Native handles returned by EloamDll; IntPtr.Zero marks "not created". m_hVideo is
+        /// Native handles returned by taldeTra.dll; IntPtr.Zero marks "not created". m_hVideo is
         /// replaced on each open and zeroed on close.
         /// </summary>
         private IntPtr m_hView;
@@ -32,15 +32,15 @@ namespace TaldeTra
         private int timer_value = 0;
 
         public System.Data.DataTable FilesPathDT { get; set; }
-        public PrivaFen.MainLibalary.OsamaLibalary OBJ = new PrivaFen.MainLibalary.OsamaLibalary();
+        public PrivaFen.MainLibalary.EvnolorLibalary OBJ = new PrivaFen.MainLibalary.EvnolorLibalary();
         public string ERR = "";
         /// <summary>
         /// The callback delegates are kept in fields so the garbage collector does not reclaim them
         /// while native code still holds the function pointers.
         /// </summary>
-        private ELOAM_DEVCHANGECALLBACK DevChangeCallBack;
-        private ELOAM_ATTACHCALLBAK attachCallback;
-        private ELOAM_IDCARDCHANGECALLBACK IdcardReadCallBack;
+        private TALLETRA_DEVCHANGECALLBACK DevChangeCallBack;
+        private TALLETRA_ATTACHCALLBAK attachCallback;
+        private TALLETRA_IDCARDCHANGECALLBACK IdcardReadCallBack;
         /// <summary>
         /// The save folder is created here so SavePath always starts pointing to an existing
         /// directory. init() runs only after InitializeComponent because it needs the control
@@ -73,18 +73,18 @@ namespace TaldeTra
         /// </summary>
         public void init()
         {
-            m_hView = TaldeTra.EloamGlobal_CreateView(eloamView.Handle, IntPtr.Zero, 0);
-            m_hThumb = TaldeTra.EloamGlobal_CreateThumbnail(eloamThumbnail.Handle, IntPtr.Zero, 0);
-            DevChangeCallBack = new ELOAM_DEVCHANGECALLBACK(DEVCHANGECALLBACK);
-            TaldeTra.EloamGlobal_InitDevs(DevChangeCallBack, this.Handle);
+            m_hView = TaldeTra.TalletraGlobal_CreateView(eloamView.Handle, IntPtr.Zero, 0);
+            m_hThumb = TaldeTra.TalletraGlobal_CreateThumbnail(eloamThumbnail.Handle, IntPtr.Zero, 0);
+            DevChangeCallBack = new TALLETRA_DEVCHANGECALLBACK(DEVCHANGECALLBACK);
+            TaldeTra.TalletraGlobal_InitDevs(DevChangeCallBack, this.Handle);
             // A failure here only warns the user. Recording is still offered, and a failure will
             // show up again when Recorde_Click tries to create or start a capture.
-            if (1 != TaldeTra.EloamGlobal_VideoCapInit())
+            if (1 != TaldeTra.TalletraGlobal_VideoCapInit())
             {
                 MessageBox.Show("Failed to initialize video recording.！");
             }
 
-            if (1 != TaldeTra.EloamGlobal_InitBarcode())
+            if (1 != TaldeTra.TalletraGlobal_InitBarcode())
             {
                 barcode.Enabled = false;
             }
@@ -92,7 +92,7 @@ namespace TaldeTra
             {
                 barcode.Enabled = true;
             }
-            TaldeTra.EloamGlobal_InitFaceDetect();
+            TaldeTra.TalletraGlobal_InitFaceDetect();
             Reset();
         }
 
@@ -109,12 +109,12 @@ namespace TaldeTra
             }
             if (1 == dbt)
             {
-                IntPtr device = TaldeTra.EloamGlobal_CreateDevice(1, idx);
+                IntPtr device = TaldeTra.TalletraGlobal_CreateDevice(1, idx);
                 m_vDevice.Add(device);
-                IntPtr devName = TaldeTra.EloamDevice_GetFriendlyName(device);
+                IntPtr devName = TaldeTra.TalletraDevice_GetFriendlyName(device);
                 string name = Marshal.PtrToStringAuto(devName);
                 selectDevice.Items.Add(name);
-                TaldeTra.EloamGlobal_DestroyString(devName);
+                TaldeTra.TalletraGlobal_DestroyString(devName);
                 // This selects the first device on first arrival. Later arrivals keep the current
                 // selection.
                 if (-1 == selectDevice.SelectedIndex)
@@ -133,7 +133,7 @@ namespace TaldeTra
                 // found by asking each handle for its index.
                 for (int i = 0; i < numCnt; ++i)
                 {
-                    if (idx == TaldeTra.EloamDevice_GetIndex(m_vDevice[i]))
+                    if (idx == TaldeTra.TalletraDevice_GetIndex(m_vDevice[i]))
                     {
                         numTemp = i;
                         break;
@@ -146,16 +146,16 @@ namespace TaldeTra
                     return;
                 }
 
-                // EloamVideo_GetDevice hands back a device reference that this method releases
+                // TalletraVideo_GetDevice hands back a device reference that this method releases
                 // right after the comparison.
-                IntPtr video = TaldeTra.EloamVideo_GetDevice(m_hVideo);
+                IntPtr video = TaldeTra.TalletraVideo_GetDevice(m_hVideo);
                 if (m_vDevice[numTemp] == video)
                 {
                     closeVideo_Click(new object(), new EventArgs());
                 }
-                TaldeTra.EloamDevice_Release(video);
+                TaldeTra.TalletraDevice_Release(video);
 
-                TaldeTra.EloamDevice_Release(m_vDevice[numTemp]);
+                TaldeTra.TalletraDevice_Release(m_vDevice[numTemp]);
                 m_vDevice.RemoveAt(numTemp);
                 selectDevice.Items.RemoveAt(numTemp);
                 // If the removal cleared the selection, this falls back to the first remaining
@@ -182,11 +182,11 @@ namespace TaldeTra
         /// </summary>
         private void closeVideo_Click(object sender, EventArgs e)
         {
-            TaldeTra.EloamView_SetText(m_hView, null, 0);
-            TaldeTra.EloamVideo_Release(m_hVideo);
+            TaldeTra.TalletraView_SetText(m_hView, null, 0);
+            TaldeTra.TalletraVideo_Release(m_hVideo);
             m_hVideo = IntPtr.Zero;
             Reset();
-            TaldeTra.EloamImage_Release(m_hImageTemp);
+            TaldeTra.TalletraImage_Release(m_hImageTemp);
             m_hImageTemp = IntPtr.Zero;
             if (timer != null)
             {
@@ -267,17 +267,17 @@ namespace TaldeTra
             {
                 // Any earlier video is released before a new one is created on the selected device
                 // with the chosen resolution index and mode.
-                TaldeTra.EloamVideo_Release(m_hVideo);
+                TaldeTra.TalletraVideo_Release(m_hVideo);
                 IntPtr device = m_vDevice[deviceIdx];
 
 
-                m_hVideo = TaldeTra.EloamDevice_CreateVideo(device, resIdx, modeInt, null, IntPtr.Zero, null, IntPtr.Zero, 0, 2);
+                m_hVideo = TaldeTra.TalletraDevice_CreateVideo(device, resIdx, modeInt, null, IntPtr.Zero, null, IntPtr.Zero, 0, 2);
 
                 // The attach delegate is stored in a field so it outlives this call while the view
                 // holds it.
-                attachCallback = new ELOAM_ATTACHCALLBAK(ATTACHCALLBAK);
-                TaldeTra.EloamView_SelectVideo(m_hView, m_hVideo, attachCallback, this.Handle);
-                TaldeTra.EloamView_SetText(m_hView, "Opening video, please wait....", RGB(255, 255, 255));
+                attachCallback = new TALLETRA_ATTACHCALLBAK(ATTACHCALLBAK);
+                TaldeTra.TalletraView_SelectVideo(m_hView, m_hVideo, attachCallback, this.Handle);
+                TaldeTra.TalletraView_SetText(m_hView, "Opening video, please wait....", RGB(255, 255, 255));
                 selectDevice.Enabled = false;
                 selectResolution.Enabled = false;
                 selectMode.Enabled = false;
@@ -314,7 +314,7 @@ namespace TaldeTra
                 shoot.Enabled = true;
                 barcode.Enabled = true;
 
-                TaldeTra.EloamVideo_RotateLeft(m_hVideo);
+                TaldeTra.TalletraVideo_RotateLeft(m_hVideo);
             }
         }
         /// <summary>
@@ -328,7 +328,7 @@ namespace TaldeTra
             if (-1 != deviceIdx)
             {
                 IntPtr device = m_vDevice[deviceIdx];
-                int subtype = TaldeTra.EloamDevice_GetSubtype(device);
+                int subtype = TaldeTra.TalletraDevice_GetSubtype(device);
                 if (0 != (subtype & 1))
                 {
                     selectMode.Items.Add("YUY2");
@@ -341,9 +341,9 @@ namespace TaldeTra
                 {
                     selectMode.Items.Add("UYVY");
                 }
-                // Devices whose Eloam type is not 1 and that support MJPG start at index 1. All
+                // Devices whose Talletra type is not 1 and that support MJPG start at index 1. All
                 // others start at the first listed mode.
-                if (1 != TaldeTra.EloamDevice_GetEloamType(device)
+                if (1 != TaldeTra.TalletraDevice_GetTalletraType(device)
                     && 0 != (subtype & 2))
                 {
                     selectMode.SelectedIndex = 1;
@@ -363,7 +363,7 @@ namespace TaldeTra
 
         /// <summary>
         /// Lists resolutions for the chosen mode as "width * height", in the device's own order.
-        /// The list index is passed straight to EloamDevice_CreateVideo as the resolution index, so
+        /// The list index is passed straight to TalletraDevice_CreateVideo as the resolution index, so
         /// the order must not change.
         /// </summary>
         private void selectMode_SelectedIndexChanged(object sender, EventArgs e)
@@ -395,11 +395,11 @@ namespace TaldeTra
                 // An unknown mode leaves the resolution list empty.
                 if (-1 != modeInt)
                 {
-                    int count = TaldeTra.EloamDevice_GetResolutionCountEx(device, modeInt);
+                    int count = TaldeTra.TalletraDevice_GetResolutionCountEx(device, modeInt);
                     for (int i = 0; i < count; ++i)
                     {
-                        int width = TaldeTra.EloamDevice_GetResolutionWidthEx(device, modeInt, i);
-                        int height = TaldeTra.EloamDevice_GetResolutionHeightEx(device, modeInt, i);
+                        int width = TaldeTra.TalletraDevice_GetResolutionWidthEx(device, modeInt, i);
+                        int height = TaldeTra.TalletraDevice_GetResolutionHeightEx(device, modeInt, i);
                         string resolution = width.ToString() + " * " + height.ToString();
                         selectResolution.Items.Add(resolution);
                     }
@@ -410,7 +410,7 @@ namespace TaldeTra
 
         /// <summary>
         /// Teardown order: the video is closed first, then each device is released, then the global
-        /// subsystems are deinitialised. EloamGlobal_DeinitDevs runs last because the earlier
+        /// subsystems are deinitialised. TalletraGlobal_DeinitDevs runs last because the earlier
         /// releases use device handles.
         /// </summary>
         private void Form1_FormClosing(object sender, FormClosingEventArgs e)
@@ -421,53 +421,53 @@ namespace TaldeTra
             int length = m_vDevice.Count;
             for (int i = 0; i < length; ++i)
             {
-                TaldeTra.EloamDevice_Release(m_vDevice[i]);
+                TaldeTra.TalletraDevice_Release(m_vDevice[i]);
             }
-            TaldeTra.EloamGlobal_DeinitFaceDetect();
-            TaldeTra.EloamThumbnail_Release(m_hThumb);
-            TaldeTra.EloamView_Release(m_hView);
-            TaldeTra.EloamGlobal_DeinitBarcode();
-            TaldeTra.EloamGlobal_DeinitDevs();
+            TaldeTra.TalletraGlobal_DeinitFaceDetect();
+            TaldeTra.TalletraThumbnail_Release(m_hThumb);
+            TaldeTra.TalletraView_Release(m_hView);
+            TaldeTra.TalletraGlobal_DeinitBarcode();
+            TaldeTra.TalletraGlobal_DeinitDevs();
         }
 
 
         private void turnLeft_Click(object sender, EventArgs e)
         {
-            TaldeTra.EloamVideo_RotateLeft(m_hVideo);
+            TaldeTra.TalletraVideo_RotateLeft(m_hVideo);
         }
 
         private void turnRight_Click(object sender, EventArgs e)
         {
-            TaldeTra.EloamVideo_RotateRight(m_hVideo);
+            TaldeTra.TalletraVideo_RotateRight(m_hVideo);
         }
 
         private void exchangeLeftRight_Click(object sender, EventArgs e)
         {
-            TaldeTra.EloamVideo_Mirror(m_hVideo);
+            TaldeTra.TalletraVideo_Mirror(m_hVideo);
         }
 
         private void exchangeUpDown_Click(object sender, EventArgs e)
         {
-            TaldeTra.EloamVideo_Flip(m_hVideo);
+            TaldeTra.TalletraVideo_Flip(m_hVideo);
         }
 
         private void openProperty_Click(object sender, EventArgs e)
         {
             // The device reference from the video is released once the property dialog returns.
-            IntPtr dev = TaldeTra.EloamVideo_GetDevice(m_hVideo);
-            TaldeTra.EloamDevice_ShowProperty(dev, this.Handle);
-            TaldeTra.EloamDevice_Release(dev);
+            IntPtr dev = TaldeTra.TalletraVideo_GetDevice(m_hVideo);
+            TaldeTra.TalletraDevice_ShowProperty(dev, this.Handle);
+            TaldeTra.TalletraDevice_Release(dev);
         }
 
         private void rectify_CheckedChanged(object sender, EventArgs e)
         {
             if (rectify.Checked)
             {
-                TaldeTra.EloamVideo_EnableDeskew(m_hVideo, 0, 0);
+                TaldeTra.TalletraVideo_EnableDeskew(m_hVideo, 0, 0);
             }
             else
             {
-                TaldeTra.EloamVideo_DisableDeskew(m_hVideo);
+                TaldeTra.TalletraVideo_DisableDeskew(m_hVideo);
             }
         }
 
@@ -475,11 +475,11 @@ namespace TaldeTra
         {
             if (removeGround.Checked)
             {
-                TaldeTra.EloamVideo_EnableDelBkColor(m_hVideo, 0);
+                TaldeTra.TalletraVideo_EnableDelBkColor(m_hVideo, 0);
             }
             else
             {
-                TaldeTra.EloamVideo_DisableDelBkColor(m_hVideo);
+                TaldeTra.TalletraVideo_DisableDelBkColor(m_hVideo);
             }
         }
 
@@ -496,12 +496,12 @@ namespace TaldeTra
         {
             if (autoShoot.Checked)
             {
-                ELOAM_MOVEDETECCALLBACK SoftMoveDetecCallback = new ELOAM_MOVEDETECCALLBACK(MOVEDETECCALLBACK);
-                TaldeTra.EloamVideo_EnableMoveDetec(m_hVideo, 0, SoftMoveDetecCallback, this.Handle);
+                TALLETRA_MOVEDETECCALLBACK SoftMoveDetecCallback = new TALLETRA_MOVEDETECCALLBACK(MOVEDETECCALLBACK);
+                TaldeTra.TalletraVideo_EnableMoveDetec(m_hVideo, 0, SoftMoveDetecCallback, this.Handle);
             }
             else
             {
-                TaldeTra.EloamVideo_DisableMoveDetec(m_hVideo);
+                TaldeTra.TalletraVideo_DisableMoveDetec(m_hVideo);
             }
         }
 
@@ -512,7 +512,7 @@ namespace TaldeTra
         /// </summary>
         private void shoot_Click(object sender, EventArgs e)
         {
-            IntPtr image = TaldeTra.EloamVideo_CreateImage(m_hVideo, 0, m_hView);
+            IntPtr image = TaldeTra.TalletraVideo_CreateImage(m_hVideo, 0, m_hView);
             if (IntPtr.Zero != image)
             {
                 string timeFlag = DateTime.Now.ToString("yyyyMMddHHmmss", System.Globalization.DateTimeFormatInfo.InvariantInfo);
@@ -528,62 +528,62 @@ namespace TaldeTra
                     else
                     {
                         IntPtr newImage;
-                        int widthTemp = TaldeTra.EloamImage_GetWidth(m_hImageTemp);
-                        int widthImage = TaldeTra.EloamImage_GetWidth(image);
+                        int widthTemp = TaldeTra.TalletraImage_GetWidth(m_hImageTemp);
+                        int widthImage = TaldeTra.TalletraImage_GetWidth(image);
                         // The canvas is as wide as the wider frame and as tall as both frames
                         // together. For example, 2000x1500 over 1800x1200 gives 2000x2700.
                         int width = widthTemp > widthImage ? widthTemp : widthImage;
-                        int heightTemp = TaldeTra.EloamImage_GetHeight(m_hImageTemp);
-                        int heightImage = TaldeTra.EloamImage_GetHeight(image);
+                        int heightTemp = TaldeTra.TalletraImage_GetHeight(m_hImageTemp);
+                        int heightImage = TaldeTra.TalletraImage_GetHeight(image);
                         int height = heightTemp + heightImage;
-                        newImage = TaldeTra.EloamGlobal_CreateImage(width, height, 3);
+                        newImage = TaldeTra.TalletraGlobal_CreateImage(width, height, 3);
                         if (IntPtr.Zero != newImage)
                         {
-                            IntPtr newRect = TaldeTra.EloamGlobal_CreateRect(0, 0, widthTemp, heightTemp);
-                            IntPtr tempRect = TaldeTra.EloamGlobal_CreateRect(0, 0, widthTemp, heightTemp);
-                            TaldeTra.EloamImage_Blend(newImage, newRect, m_hImageTemp, tempRect, 0, 0);
-                            TaldeTra.EloamRect_Release(newRect);
-                            TaldeTra.EloamRect_Release(tempRect);
+                            IntPtr newRect = TaldeTra.TalletraGlobal_CreateRect(0, 0, widthTemp, heightTemp);
+                            IntPtr tempRect = TaldeTra.TalletraGlobal_CreateRect(0, 0, widthTemp, heightTemp);
+                            TaldeTra.TalletraImage_Blend(newImage, newRect, m_hImageTemp, tempRect, 0, 0);
+                            TaldeTra.TalletraRect_Release(newRect);
+                            TaldeTra.TalletraRect_Release(tempRect);
 
                             // The second frame is placed directly under the first, starting at y =
                             // heightTemp, for example y = 1500.
-                            newRect = TaldeTra.EloamGlobal_CreateRect(0, heightTemp, widthImage, heightImage);
-                            tempRect = TaldeTra.EloamGlobal_CreateRect(0, 0, widthImage, heightImage);
-                            TaldeTra.EloamImage_Blend(newImage, newRect, image, tempRect, 0, 0);
-                            TaldeTra.EloamRect_Release(newRect);
-                            TaldeTra.EloamRect_Release(tempRect);
+                            newRect = TaldeTra.TalletraGlobal_CreateRect(0, heightTemp, widthImage, heightImage);
+                            tempRect = TaldeTra.TalletraGlobal_CreateRect(0, 0, widthImage, heightImage);
+                            TaldeTra.TalletraImage_Blend(newImage, newRect, image, tempRect, 0, 0);
+                            TaldeTra.TalletraRect_Release(newRect);
+                            TaldeTra.TalletraRect_Release(tempRect);
 
-                            if (1 == TaldeTra.EloamImage_Save(newImage, pathfileName, 0))
+                            if (1 == TaldeTra.TalletraImage_Save(newImage, pathfileName, 0))
                             {
-                                TaldeTra.EloamThumbnail_Add(m_hThumb, pathfileName);
+                                TaldeTra.TalletraThumbnail_Add(m_hThumb, pathfileName);
                             }
-                            TaldeTra.EloamImage_Release(newImage);
+                            TaldeTra.TalletraImage_Release(newImage);
                         }
                     }
                     // Both source frames are released after combining, whether or not the save
                     // succeeded, and the pending state is cleared.
-                    TaldeTra.EloamImage_Release(m_hImageTemp);
+                    TaldeTra.TalletraImage_Release(m_hImageTemp);
                     m_hImageTemp = IntPtr.Zero;
-                    TaldeTra.EloamImage_Release(image);
+                    TaldeTra.TalletraImage_Release(image);
                 }
                 else
                 {
-                    if (1 == TaldeTra.EloamImage_Save(image, pathfileName, 0))
+                    if (1 == TaldeTra.TalletraImage_Save(image, pathfileName, 0))
                     {
-                        TaldeTra.EloamView_PlayCaptureEffect(m_hView);
-                        TaldeTra.EloamThumbnail_Add(m_hThumb, pathfileName);
+                        TaldeTra.TalletraView_PlayCaptureEffect(m_hView);
+                        TaldeTra.TalletraThumbnail_Add(m_hThumb, pathfileName);
                         // Barcodes are read from the saved frame only when the save succeeded. All
                         // results are joined with line breaks.
                         if (barcode.Checked)
                         {
-                            TaldeTra.EloamGlobal_DiscernBarcode(image);
-                            int count = TaldeTra.EloamGlobal_GetBarcodeCount();
+                            TaldeTra.TalletraGlobal_DiscernBarcode(image);
+                            int count = TaldeTra.TalletraGlobal_GetBarcodeCount();
                             if (count > 0)
                             {
                                 string barcodeString = "";
                                 for (int i = 0; i < count; ++i)
                                 {
-                                    barcodeString += TaldeTra.EloamGlobal_GetBarcodeData(i) + "\r\n";
+                                    barcodeString += TaldeTra.TalletraGlobal_GetBarcodeData(i) + "\r\n";
                                 }
 
                                 MessageBox.Show(barcodeString);
@@ -594,7 +594,7 @@ namespace TaldeTra
                             }
                         }
                     }
-                    TaldeTra.EloamImage_Release(image);
+                    TaldeTra.TalletraImage_Release(image);
                 }
             }
         }
@@ -658,7 +658,7 @@ namespace TaldeTra
             if (!compoundShoot.Checked
                 && IntPtr.Zero != m_hImageTemp)
             {
-                TaldeTra.EloamImage_Release(m_hImageTemp);
+                TaldeTra.TalletraImage_Release(m_hImageTemp);
                 m_hImageTemp = IntPtr.Zero;
             }
         }
@@ -671,8 +671,8 @@ namespace TaldeTra
         {
             if (IntPtr.Zero != m_hVideo)
             {
-                int width = TaldeTra.EloamVideo_GetWidth(m_hVideo);
-                int height = TaldeTra.EloamVideo_GetHeight(m_hVideo);
+                int width = TaldeTra.TalletraVideo_GetWidth(m_hVideo);
+                int height = TaldeTra.TalletraVideo_GetHeight(m_hVideo);
                 // 1920000 is 1600 x 1200. Above that, the user can cancel with Yes, or choose No
                 // to record at 1600x1200.
                 if (width * height > 1920000)
@@ -691,11 +691,11 @@ namespace TaldeTra
                 }
                 if (IntPtr.Zero != m_cap)
                 {
-                    TaldeTra.EloamGlobal_VideoCapStop(m_cap);
-                    TaldeTra.EloamGlobal_DestroyVideoCap(m_cap);
+                    TaldeTra.TalletraGlobal_VideoCapStop(m_cap);
+                    TaldeTra.TalletraGlobal_DestroyVideoCap(m_cap);
                     m_cap = IntPtr.Zero;
                 }
-                m_cap = TaldeTra.EloamGlobal_CreatVideoCap();
+                m_cap = TaldeTra.TalletraGlobal_CreatVideoCap();
                 if (IntPtr.Zero == m_cap)
                 {
                     MessageBox.Show("Failed to create the Video recording object.");
@@ -704,7 +704,7 @@ namespace TaldeTra
 
                 // -1 records without audio. Otherwise the first audio device is used.
                 int audioDevOn = -1;
-                int audioDevCount = TaldeTra.EloamGlobal_VideoCapGetAudioDevNum();
+                int audioDevCount = TaldeTra.TalletraGlobal_VideoCapGetAudioDevNum();
                 if (audioDevCount > 0)
                 {
                     audioDevOn = 0;
@@ -712,17 +712,17 @@ namespace TaldeTra
 
                 string timeFlag = DateTime.Now.ToString("yyyyMMddHHmmss", System.Globalization.DateTimeFormatInfo.InvariantInfo);
                 string fileName = this.SavePath.Text + "//" + timeFlag + ".avi";
-                if (1 != TaldeTra.EloamGlobal_VideoCapPreCap(m_cap, fileName, audioDevOn, 15, 1, width, height, 1))
+                if (1 != TaldeTra.TalletraGlobal_VideoCapPreCap(m_cap, fileName, audioDevOn, 15, 1, width, height, 1))
                 {
                     MessageBox.Show("Video recording preprocessing failed.");
                     return;
                 }
-                if (1 != TaldeTra.EloamGlobal_VideoCapAddVideoSrc(m_cap, m_hVideo))
+                if (1 != TaldeTra.TalletraGlobal_VideoCapAddVideoSrc(m_cap, m_hVideo))
                 {
                     MessageBox.Show("Failed to add the video source.");
                     return;
                 }
-                if (1 != TaldeTra.EloamGlobal_VideoCapStart(m_cap))
+                if (1 != TaldeTra.TalletraGlobal_VideoCapStart(m_cap))
                 {
                     MessageBox.Show("Failed to start video recording.");
                     return;
@@ -736,8 +736,8 @@ namespace TaldeTra
             if (IntPtr.Zero != m_hVideo
                 && IntPtr.Zero != m_cap)
             {
-                TaldeTra.EloamGlobal_VideoCapStop(m_cap);
-                TaldeTra.EloamGlobal_DestroyVideoCap(m_cap);
+                TaldeTra.TalletraGlobal_VideoCapStop(m_cap);
+                TaldeTra.TalletraGlobal_DestroyVideoCap(m_cap);
                 m_cap = IntPtr.Zero;
                 MessageBox.Show("Video recording has been stopped.");
             }
@@ -755,31 +755,31 @@ namespace TaldeTra
             {
                 Directory.CreateDirectory(pictureDir);
             }
-            if (1 > TaldeTra.EloamGlobal_InitIdCard(null, IntPtr.Zero))
+            if (1 > TaldeTra.TalletraGlobal_InitIdCard(null, IntPtr.Zero))
             {
                 MessageBox.Show("Failed to initialize the second-generation ID card. Please check if the second-generation ID card reading mode is enabled or if the second-generation ID card driver is installed!");
                 return;
             }
-            if (1 == TaldeTra.EloamGlobal_ReadIdCard())
+            if (1 == TaldeTra.TalletraGlobal_ReadIdCard())
             {
                 string cardInfo = "";
                 for (int i = 0; i < 18; ++i)
                 {
-                    cardInfo += TaldeTra.EloamGlobal_GetIdCardData(i) + "\r\n";
+                    cardInfo += TaldeTra.TalletraGlobal_GetIdCardData(i) + "\r\n";
                 }
-                cardInfo += TaldeTra.EloamGlobal_GetIdCardData(19);
-                cardInfo += TaldeTra.EloamGlobal_GetIdCardData(25);
-                cardInfo += TaldeTra.EloamGlobal_GetIdCardData(26);
-                IntPtr idCardImage = TaldeTra.EloamGlobal_GetIdCardImage(1);
-                TaldeTra.EloamImage_Save(idCardImage, pictureDir + "\\IDCard.jpg", 0);
-                TaldeTra.EloamImage_Release(idCardImage);
+                cardInfo += TaldeTra.TalletraGlobal_GetIdCardData(19);
+                cardInfo += TaldeTra.TalletraGlobal_GetIdCardData(25);
+                cardInfo += TaldeTra.TalletraGlobal_GetIdCardData(26);
+                IntPtr idCardImage = TaldeTra.TalletraGlobal_GetIdCardImage(1);
+                TaldeTra.TalletraImage_Save(idCardImage, pictureDir + "\\IDCard.jpg", 0);
+                TaldeTra.TalletraImage_Release(idCardImage);
                 MessageBox.Show(cardInfo);
             }
             else
             {
                 MessageBox.Show("Failed to start the second-generation ID card reader.！");
             }
-            TaldeTra.EloamGlobal_DeinitIdCard();
+            TaldeTra.TalletraGlobal_DeinitIdCard();
         }
 
         private void IDCARDREADCALLBACK(int ret, IntPtr userData)
@@ -796,11 +796,11 @@ namespace TaldeTra
             string cardInfo = "";
             for (int i = 0; i < 17; ++i)
             {
-                cardInfo += TaldeTra.EloamGlobal_GetIdCardData(i) + "\r\n";
+                cardInfo += TaldeTra.TalletraGlobal_GetIdCardData(i) + "\r\n";
             }
-            IntPtr idCardImage = TaldeTra.EloamGlobal_GetIdCardImage(1);
-            TaldeTra.EloamImage_Save(idCardImage, pictureDir + "\\IDCard.jpg", 0);
-            TaldeTra.EloamImage_Release(idCardImage);
+            IntPtr idCardImage = TaldeTra.TalletraGlobal_GetIdCardImage(1);
+            TaldeTra.TalletraImage_Save(idCardImage, pictureDir + "\\IDCard.jpg", 0);
+            TaldeTra.TalletraImage_Release(idCardImage);
             MessageBox.Show(cardInfo);
         }
 
@@ -808,11 +808,11 @@ namespace TaldeTra
         {
             if (rectify.Checked)
             {
-                TaldeTra.EloamGlobal_EnableFaceRectCrop(m_hVideo, 1);
+                TaldeTra.TalletraGlobal_EnableFaceRectCrop(m_hVideo, 1);
             }
             else
             {
-                TaldeTra.EloamGlobal_DisableFaceRectCrop(m_hVideo);
+                TaldeTra.TalletraGlobal_DisableFaceRectCrop(m_hVideo);
             }
         }
 
@@ -824,23 +824,23 @@ namespace TaldeTra
         private void button2_Click(object sender, EventArgs e)
         {
             IntPtr idCardImage = IntPtr.Zero;
-            if (1 == TaldeTra.EloamGlobal_InitIdCard(null, IntPtr.Zero))
+            if (1 == TaldeTra.TalletraGlobal_InitIdCard(null, IntPtr.Zero))
             {
-                if (1 == TaldeTra.EloamGlobal_ReadIdCard())
+                if (1 == TaldeTra.TalletraGlobal_ReadIdCard())
                 {
                     string cardInfo = "";
                     for (int i = 0; i < 17; ++i)
                     {
-                        cardInfo += TaldeTra.EloamGlobal_GetIdCardData(i) + "\r\n";
+                        cardInfo += TaldeTra.TalletraGlobal_GetIdCardData(i) + "\r\n";
                     }
-                    idCardImage = TaldeTra.EloamGlobal_GetIdCardImage(1);
+                    idCardImage = TaldeTra.TalletraGlobal_GetIdCardImage(1);
                     MessageBox.Show(cardInfo);
                 }
                 else
                 {
                     MessageBox.Show("Failed to start the second-generation ID card reader.！");
                 }
-                TaldeTra.EloamGlobal_DeinitIdCard();
+                TaldeTra.TalletraGlobal_DeinitIdCard();
             }
             else
             {
@@ -849,12 +849,12 @@ namespace TaldeTra
 
             if (IntPtr.Zero != m_hVideo)
             {
-                TaldeTra.EloamGlobal_EnableFaceRectCrop(m_hVideo, 1);
-                IntPtr image = TaldeTra.EloamVideo_CreateImage(m_hVideo, 0, m_hView);
+                TaldeTra.TalletraGlobal_EnableFaceRectCrop(m_hVideo, 1);
+                IntPtr image = TaldeTra.TalletraVideo_CreateImage(m_hVideo, 0, m_hView);
                 if (IntPtr.Zero != idCardImage)
                 {
-                    int result = TaldeTra.EloamGlobal_DiscernFaceDetect(idCardImage, image);
-                    TaldeTra.EloamImage_Release(image);
+                    int result = TaldeTra.TalletraGlobal_DiscernFaceDetect(idCardImage, image);
+                    TaldeTra.TalletraImage_Release(image);
                     MessageBox.Show("" + "The similarity is:" + result + "(The range is from 0 to 100, and it is generally considered a successful match if the similarity is greater than 50.)");
                 }
                 else
@@ -864,13 +864,13 @@ namespace TaldeTra
             }
             if (IntPtr.Zero != idCardImage)
             {
-                TaldeTra.EloamImage_Release(idCardImage);
+                TaldeTra.TalletraImage_Release(idCardImage);
             }
         }
 
         private void button3_Click(object sender, EventArgs e)
         {
-            MessageBox.Show(TaldeTra.EloamDevice_GetSonixSerialNumberNEW());
+            MessageBox.Show(TaldeTra.TalletraDevice_GetSonixSerialNumberNEW());
         }
 
         /// <summary>
@@ -911,10 +911,10 @@ namespace TaldeTra
         {
             FilesPathDT = new System.Data.DataTable();
             FilesPathDT.Columns.Add("FilePath", typeof(string));
-            var ThembCount = TaldeTra.EloamThumbnail_GetCount(m_hThumb);
+            var ThembCount = TaldeTra.TalletraThumbnail_GetCount(m_hThumb);
             for (int i = 0; i < ThembCount; i++)
             {
-                string FileName = TaldeTra.EloamThumbnail_GetFileName(m_hThumb, i);
+                string FileName = TaldeTra.TalletraThumbnail_GetFileName(m_hThumb, i);
                 FilesPathDT.Rows.Add(FileName);
             }
             Close();
