@@ -1,0 +1,429 @@
+// Stands in for DevExpress DevExpress.XtraGrid: the grid control. Its main view's rows are shown by a DataGridView inside
+// (virtual mode: cells are read from and written back to the view); mouse, key and menu actions are passed to the view.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.Drawing;
+using System.Linq;
+using System.Windows.Forms;
+using DevExpress.Utils;
+using DevExpress.XtraGrid.Columns;
+using DevExpress.XtraGrid.Views.Base;
+using DevExpress.XtraGrid.Views.Grid;
+using DevExpress.XtraGrid.Views.Grid.ViewInfo;
+
+namespace DevExpress.XtraGrid
+{
+    public class GridControl : UserControl, ISupportInitialize
+    {
+        public const int InvalidRowHandle = int.MinValue;
+        public const int NewItemRowHandle = int.MinValue + 1;
+        public const int AutoFilterRowHandle = int.MinValue + 2;
+
+        readonly DataGridView grid;
+        readonly Label footer;
+        readonly TextBox findBox;
+        BaseView mainView;
+        object dataSource;
+        int updateLock, syncing;
+
+        public GridControl()
+        {
+            grid = new DataGridView
+            {
+                Dock = DockStyle.Fill, VirtualMode = true, AllowUserToAddRows = false, AllowUserToDeleteRows = false,
+                AllowUserToOrderColumns = true, SelectionMode = DataGridViewSelectionMode.FullRowSelect, MultiSelect = false,
+                AutoGenerateColumns = false, BackgroundColor = SystemColors.Window, BorderStyle = BorderStyle.None,
+                EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2,
+            };
+            footer = new Label { Dock = DockStyle.Bottom, Height = 22, Visible = false, TextAlign = ContentAlignment.MiddleLeft };
+            findBox = new TextBox { Dock = DockStyle.Top, Visible = false };
+            Controls.Add(grid);
+            Controls.Add(footer);
+            Controls.Add(findBox);
+            ViewCollection = new ViewRepositoryCollection(this);
+            LevelTree = new GridLevelTree(this);
+            HookGrid();
+            findBox.TextChanged += (s, e) => (mainView as ColumnView)?.ApplyFindFilter(findBox.Text);
+            MainView = new GridView();
+        }
+
+        public BaseView MainView
+        {
+            get => mainView;
+            set
+            {
+                if (value == null || value == mainView) return;
+                mainView = value;
+                if (value.GridControl != this) value.GridControl = this;
+                if (!ViewCollection.Contains(value)) ViewCollection.Add(value);
+                if (dataSource != null && value is ColumnView cv) cv.SetDataSource(dataSource);
+                SyncView();
+            }
+        }
+        public BaseView DefaultView => mainView;
+        public BaseView FocusedView { get => mainView; set { } }
+        public ViewRepositoryCollection ViewCollection { get; }
+        public GridLevelTree LevelTree { get; }
+        public ControlNavigator EmbeddedNavigator { get; } = new ControlNavigator();
+        public bool UseEmbeddedNavigator { get; set; }
+        public bool IsPrinting => false;
+        public bool ShowOnlyPredefinedDetails { get; set; }
+
+        public object DataSource
+        {
+            get => dataSource ?? (mainView as ColumnView)?.DataSource;
+            set
+            {
+                dataSource = value;
+                (mainView as ColumnView)?.SetDataSource(value);
+                foreach (var v in ViewCollection.OfType<ColumnView>()) if (v != mainView && v.SourceView == null && v.DataSource == null) { }
+                DataSourceChanged?.Invoke(this, EventArgs.Empty);
+            }
+        }
+        public string DataMember { get; set; } = "";
+        public event EventHandler DataSourceChanged;
+
+        public void BeginInit() { updateLock++; }
+        public void EndInit() { if (updateLock > 0) updateLock--; SyncView(); }
+        public void BeginUpdate() { updateLock++; }
+        public void EndUpdate() { if (updateLock > 0) updateLock--; SyncView(); }
+        public void ForceInitialize() => SyncView();
+        public void RefreshDataSource() { (mainView as ColumnView)?.RefreshData(); SyncView(); }
+        public bool ProcessGridKey(KeyEventArgs e) { OnGridKeyDown(grid, e); return e.Handled; }
+
+        public void ExportToXlsx(string path) => mainView?.ExportToXlsx(path);
+        public void ExportToXls(string path) => mainView?.ExportToXls(path);
+        public void ExportToCsv(string path) => mainView?.ExportToCsv(path);
+        public void ExportToPdf(string path) => mainView?.ExportToPdf(path);
+        public void ExportToHtml(string path) => mainView?.ExportToHtml(path);
+        public void ShowPrintPreview() => mainView?.ShowPrintPreview();
+        public void ShowRibbonPrintPreview() => mainView?.ShowPrintPreview();
+        public void Print() => mainView?.Print();
+
+        // ---- showing the main view ----
+        ColumnView View => mainView as ColumnView;
+        List<GridColumn> shownColumns = new List<GridColumn>();
+
+        internal void SyncView()
+        {
+            var cv = View;
+            if (cv == null || updateLock > 0 || syncing > 0 || IsDisposed) return;
+            syncing++;
+            try
+            {
+                var cols = cv.VisibleColumnsList.ToList();
+                if (!cols.SequenceEqual(shownColumns))
+                {
+                    grid.Columns.Clear();
+                    foreach (var c in cols)
+                    {
+                        DataGridViewColumn dc = c.ColumnType == typeof(bool) ? (DataGridViewColumn)new DataGridViewCheckBoxColumn() : new DataGridViewTextBoxColumn();
+                        dc.Tag = c;
+                        dc.SortMode = DataGridViewColumnSortMode.Programmatic;
+                        grid.Columns.Add(dc);
+                    }
+                    shownColumns = cols;
+                }
+                var gv = cv as GridView;
+                bool editable = cv.OptionsBehavior.Editable && !cv.OptionsBehavior.ReadOnly;
+                foreach (DataGridViewColumn dc in grid.Columns)
+                {
+                    var c = (GridColumn)dc.Tag;
+                    dc.HeaderText = c.GetCaption();
+                    dc.Name = string.IsNullOrEmpty(c.Name) ? c.FieldName : c.Name;
+                    dc.ToolTipText = c.ToolTip ?? "";
+                    if (gv == null || !gv.OptionsView.ColumnAutoWidth) dc.Width = Math.Max(c.Width, 5);
+                    dc.ReadOnly = !editable || !c.OptionsColumn.AllowEdit || c.OptionsColumn.ReadOnly || (c.UnboundType != DevExpress.Data.UnboundColumnType.Bound && !string.IsNullOrEmpty(c.UnboundExpression));
+                    dc.HeaderCell.SortGlyphDirection = c.SortOrder == DevExpress.Data.ColumnSortOrder.Ascending ? SortOrder.Ascending : c.SortOrder == DevExpress.Data.ColumnSortOrder.Descending ? SortOrder.Descending : SortOrder.None;
+                    dc.Frozen = c.Fixed == FixedStyle.Left;
+                }
+                grid.MultiSelect = cv.OptionsSelection.MultiSelect;
+                if (gv != null)
+                {
+                    grid.RowHeadersVisible = gv.OptionsView.ShowIndicator;
+                    grid.ColumnHeadersVisible = gv.OptionsView.ShowColumnHeaders;
+                    grid.AutoSizeColumnsMode = gv.OptionsView.ColumnAutoWidth ? DataGridViewAutoSizeColumnsMode.Fill : DataGridViewAutoSizeColumnsMode.None;
+                    if (gv.RowHeight > 0) grid.RowTemplate.Height = gv.RowHeight;
+                    footer.Visible = gv.OptionsView.ShowFooter;
+                    if (footer.Visible) footer.Text = string.Join("   ", cv.Columns.Cast<GridColumn>().SelectMany(c => c.Summary.Cast<GridSummaryItem>()
+                        .Where(s => s.SummaryType != DevExpress.Data.SummaryItemType.None).Select(s => c.GetCaption() + ": " + s.GetDisplayText(s.SummaryValue))));
+                }
+                findBox.Visible = cv.OptionsFind.AlwaysVisible || (gv?.IsFindPanelVisible ?? false);
+                int count = cv.RowCount;
+                if (grid.RowCount != count)
+                {
+                    try { grid.RowCount = count; }
+                    catch (InvalidOperationException) { grid.CurrentCell = null; grid.RowCount = count; }
+                }
+                grid.Invalidate();
+            }
+            finally { syncing--; }
+            SyncFocus();
+        }
+
+        internal void SyncFocus()
+        {
+            var cv = View;
+            if (cv == null || syncing > 0 || grid.Columns.Count == 0) return;
+            int row = cv.FocusedRowHandle;
+            syncing++;
+            try
+            {
+                if (row < 0 || row >= grid.RowCount) return;
+                int colIndex = Math.Max(0, shownColumns.IndexOf(cv.FocusedColumn));
+                var cell = grid.Rows[row].Cells[colIndex];
+                if (grid.CurrentCell != cell && cell.Visible) grid.CurrentCell = cell;
+            }
+            catch (InvalidOperationException) { }
+            finally { syncing--; }
+        }
+
+        internal void SyncSelection()
+        {
+            var cv = View;
+            if (cv == null || syncing > 0 || !cv.OptionsSelection.MultiSelect) return;
+            syncing++;
+            try
+            {
+                var sel = new HashSet<int>(cv.GetSelectedRows());
+                for (int i = 0; i < grid.RowCount; i++) grid.Rows[i].Selected = sel.Contains(i);
+            }
+            finally { syncing--; }
+        }
+
+        internal void MakeRowVisible(int rowHandle)
+        {
+            if (rowHandle >= 0 && rowHandle < grid.RowCount && grid.Rows[rowHandle].Displayed == false)
+                try { grid.FirstDisplayedScrollingRowIndex = rowHandle; } catch (InvalidOperationException) { }
+        }
+        internal void BeginCellEdit() { if (grid.CurrentCell != null) grid.BeginEdit(true); }
+        internal void EndCellEdit() { if (grid.IsCurrentCellInEditMode) grid.EndEdit(); }
+        internal int MeasureColumn(GridColumn c)
+        {
+            int i = shownColumns.IndexOf(c);
+            return i < 0 ? 0 : grid.Columns[i].GetPreferredWidth(DataGridViewAutoSizeColumnMode.AllCells, true);
+        }
+        internal Rectangle GetColumnBounds(GridColumn c)
+        {
+            int i = shownColumns.IndexOf(c);
+            return i < 0 ? Rectangle.Empty : grid.GetColumnDisplayRectangle(i, false);
+        }
+
+        internal GridHitInfo CalcHitInfo(Point p)
+        {
+            var h = grid.HitTest(p.X, p.Y);
+            GridColumn col = h.ColumnIndex >= 0 && h.ColumnIndex < shownColumns.Count ? shownColumns[h.ColumnIndex] : null;
+            switch (h.Type)
+            {
+                case DataGridViewHitTestType.Cell: return new GridHitInfo(GridHitTest.RowCell, h.RowIndex, col, p);
+                case DataGridViewHitTestType.RowHeader: return new GridHitInfo(GridHitTest.RowIndicator, h.RowIndex, null, p);
+                case DataGridViewHitTestType.ColumnHeader: return new GridHitInfo(GridHitTest.Column, InvalidRowHandle, col, p);
+                case DataGridViewHitTestType.TopLeftHeader: return new GridHitInfo(GridHitTest.ColumnPanel, InvalidRowHandle, null, p);
+                case DataGridViewHitTestType.HorizontalScrollBar: return new GridHitInfo(GridHitTest.HScrollBar, InvalidRowHandle, null, p);
+                case DataGridViewHitTestType.VerticalScrollBar: return new GridHitInfo(GridHitTest.VScrollBar, InvalidRowHandle, null, p);
+            }
+            return new GridHitInfo(GridHitTest.EmptyRow, InvalidRowHandle, null, p);
+        }
+
+        GridColumn ColumnAt(int index) => index >= 0 && index < shownColumns.Count ? shownColumns[index] : null;
+
+        void HookGrid()
+        {
+            grid.CellValueNeeded += (s, e) =>
+            {
+                var cv = View; var c = ColumnAt(e.ColumnIndex);
+                if (cv == null || c == null) return;
+                e.Value = grid.Columns[e.ColumnIndex] is DataGridViewCheckBoxColumn ? cv.GetRowCellValue(e.RowIndex, c) is true : (object)cv.GetRowCellDisplayText(e.RowIndex, c);
+            };
+            grid.CellValuePushed += (s, e) =>
+            {
+                var cv = View; var c = ColumnAt(e.ColumnIndex);
+                if (cv == null || c == null) return;
+                cv.SetRowCellValue(e.RowIndex, c, ConvertTo(e.Value, c.ColumnType));
+            };
+            grid.CellFormatting += (s, e) =>
+            {
+                var gv = mainView as GridView; var c = ColumnAt(e.ColumnIndex);
+                if (gv == null || c == null || e.RowIndex < 0) return;
+                var a = new AppearanceObject();
+                a.Assign(gv.Appearance.Row);
+                if (gv.OptionsView.EnableAppearanceEvenRow && e.RowIndex % 2 == 1) Merge(a, gv.Appearance.EvenRow);
+                if (gv.OptionsView.EnableAppearanceOddRow && e.RowIndex % 2 == 0) Merge(a, gv.Appearance.OddRow);
+                Merge(a, c.AppearanceCell);
+                if (gv.HasStyleHandlers)
+                {
+                    gv.RaiseRowStyle(new RowStyleEventArgs(e.RowIndex, a));
+                    gv.RaiseRowCellStyle(new RowCellStyleEventArgs(e.RowIndex, c, a, gv.GetRowCellValue(e.RowIndex, c)));
+                }
+                if (a.Options.UseBackColor && !a.BackColor.IsEmpty) e.CellStyle.BackColor = a.BackColor;
+                if (a.Options.UseForeColor && !a.ForeColor.IsEmpty) e.CellStyle.ForeColor = a.ForeColor;
+                Font f = a.Options.UseFont && a.Font != null ? a.Font : null;
+                if (a.FontStyleDelta != FontStyle.Regular) f = new Font(f ?? grid.Font, (f ?? grid.Font).Style | a.FontStyleDelta);
+                if (f != null) e.CellStyle.Font = f;
+                if (a.TextOptions.HAlignment != HorzAlignment.Default)
+                    e.CellStyle.Alignment = a.TextOptions.HAlignment == HorzAlignment.Near ? DataGridViewContentAlignment.MiddleLeft : a.TextOptions.HAlignment == HorzAlignment.Center ? DataGridViewContentAlignment.MiddleCenter : DataGridViewContentAlignment.MiddleRight;
+            };
+            grid.CurrentCellChanged += (s, e) =>
+            {
+                if (syncing > 0 || grid.CurrentCell == null) return;
+                syncing++;
+                try { View?.OnGridFocus(grid.CurrentCell.RowIndex, ColumnAt(grid.CurrentCell.ColumnIndex)); }
+                finally { syncing--; }
+            };
+            grid.SelectionChanged += (s, e) =>
+            {
+                var cv = View;
+                if (syncing > 0 || cv == null || !cv.OptionsSelection.MultiSelect) return;
+                syncing++;
+                try { cv.SetSelection(grid.SelectedRows.Cast<DataGridViewRow>().Select(r => r.Index).Concat(grid.SelectedCells.Cast<DataGridViewCell>().Select(x => x.RowIndex)).Distinct()); }
+                finally { syncing--; }
+            };
+            grid.CellBeginEdit += (s, e) => { var cv = View; if (cv != null && !cv.RaiseShowingEditor()) e.Cancel = true; };
+            grid.EditingControlShowing += (s, e) => View?.RaiseShownEditor();
+            grid.CellEndEdit += (s, e) => View?.RaiseHiddenEditor();
+            grid.CellValidating += (s, e) =>
+            {
+                if (!(mainView is GridView gv) || !grid.IsCurrentCellInEditMode) return;
+                var args = new DevExpress.XtraEditors.Controls.BaseContainerValidateEditorEventArgs(e.FormattedValue);
+                if (!gv.RaiseValidatingEditor(args)) e.Cancel = true;
+            };
+            grid.DataError += (s, e) => e.ThrowException = false;
+            grid.ColumnHeaderMouseClick += (s, e) =>
+            {
+                var c = ColumnAt(e.ColumnIndex);
+                if (e.Button != MouseButtons.Left || c == null || !c.OptionsColumn.AllowSort || (mainView is GridView g && !g.OptionsCustomization.AllowSort)) return;
+                var cv = View;
+                cv.BeginUpdate();
+                var next = c.SortOrder == DevExpress.Data.ColumnSortOrder.Ascending ? DevExpress.Data.ColumnSortOrder.Descending : DevExpress.Data.ColumnSortOrder.Ascending;
+                if ((ModifierKeys & Keys.Shift) == 0) foreach (GridColumn o in cv.Columns) if (o != c && o.GroupIndex < 0) o.SortOrder = DevExpress.Data.ColumnSortOrder.None;
+                c.SortOrder = next;
+                cv.EndUpdate();
+                (mainView as GridView)?.RaiseEndSorting();
+            };
+            grid.ColumnWidthChanged += (s, e) =>
+            {
+                var c = ColumnAt(e.Column.Index);
+                if (syncing > 0 || c == null || grid.AutoSizeColumnsMode == DataGridViewAutoSizeColumnsMode.Fill) return;
+                syncing++;
+                try { c.Width = e.Column.Width; (mainView as GridView)?.RaiseColumnWidthChanged(); } finally { syncing--; }
+            };
+            grid.ColumnDisplayIndexChanged += (s, e) =>
+            {
+                var c = e.Column.Tag as GridColumn;
+                if (syncing > 0 || c == null) return;
+                syncing++;
+                try { c.VisibleIndex = e.Column.DisplayIndex; (mainView as GridView)?.RaiseColumnPositionChanged(c); } finally { syncing--; }
+            };
+            grid.CellMouseClick += (s, e) =>
+            {
+                if (!(mainView is GridView gv) || e.RowIndex < 0) return;
+                var me = new MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta);
+                var hit = CalcHitInfo(grid.PointToClient(Cursor.Position));
+                var c = ColumnAt(e.ColumnIndex);
+                if (c != null) gv.RaiseRowCellClick(new RowCellClickEventArgs(me, e.RowIndex, c, gv.GetRowCellValue(e.RowIndex, c), hit));
+                gv.RaiseRowClick(new RowClickEventArgs(me, e.RowIndex, hit));
+            };
+            grid.MouseDown += (s, e) =>
+            {
+                mainView?.RaiseMouseDown(e);
+                OnMouseDown(e);
+                if (e.Button == MouseButtons.Right) ShowViewMenu(e.Location);
+            };
+            grid.MouseUp += (s, e) => { mainView?.RaiseMouseUp(e); OnMouseUp(e); };
+            grid.MouseMove += (s, e) => { mainView?.RaiseMouseMove(e); OnMouseMove(e); };
+            grid.Click += (s, e) => { mainView?.RaiseClick(); OnClick(e); };
+            grid.DoubleClick += (s, e) => { mainView?.RaiseDoubleClick(); OnDoubleClick(e); };
+            grid.MouseDoubleClick += (s, e) => OnMouseDoubleClick(e);
+            grid.KeyDown += OnGridKeyDown;
+            grid.KeyUp += (s, e) => { mainView?.RaiseKeyUp(e); if (!e.Handled) OnKeyUp(e); };
+            grid.KeyPress += (s, e) => { mainView?.RaiseKeyPress(e); if (!e.Handled) OnKeyPress(e); };
+            grid.GotFocus += (s, e) => mainView?.RaiseGotFocus();
+            grid.LostFocus += (s, e) => mainView?.RaiseLostFocus();
+        }
+
+        void OnGridKeyDown(object sender, KeyEventArgs e)
+        {
+            mainView?.RaiseKeyDown(e);
+            if (!e.Handled) OnKeyDown(e);
+            var cv = View;
+            if (e.Handled || cv == null) return;
+            if (e.KeyCode == Keys.Delete && e.Control && cv.OptionsBehavior.AllowDeleteRows && cv.OptionsBehavior.Editable && !cv.OptionsBehavior.ReadOnly)
+            { cv.DeleteRow(cv.FocusedRowHandle); e.Handled = true; }
+        }
+
+        void ShowViewMenu(Point location)
+        {
+            if (!(mainView is GridView gv)) return;
+            var hit = CalcHitInfo(location);
+            if (hit.InRow && hit.RowHandle >= 0) gv.FocusedRowHandle = hit.RowHandle;
+            var type = hit.InRow ? GridMenuType.Row : hit.InColumnPanel ? GridMenuType.Column : GridMenuType.User;
+            var menu = new DevExpress.XtraGrid.Menu.GridViewMenu(gv) { MenuType = type };
+            var e = new PopupMenuShowingEventArgs(type, menu, hit, location);
+            gv.RaisePopupMenuShowing(e);
+            if (e.Allow && e.Menu != null && e.Menu.Items.Count > 0) e.Menu.ToContextMenu().Show(grid, location);
+        }
+
+        static void Merge(AppearanceObject target, AppearanceObject source)
+        {
+            if (source.Options.UseBackColor) target.BackColor = source.BackColor;
+            if (source.Options.UseForeColor) target.ForeColor = source.ForeColor;
+            if (source.Options.UseFont) target.Font = source.Font;
+            if (source.FontStyleDelta != FontStyle.Regular) target.FontStyleDelta = source.FontStyleDelta;
+            if (source.TextOptions.HAlignment != HorzAlignment.Default) target.TextOptions.HAlignment = source.TextOptions.HAlignment;
+        }
+
+        static object ConvertTo(object value, Type type)
+        {
+            if (value == null || value is DBNull) return DBNull.Value;
+            if (type == null || type == typeof(object) || type.IsInstanceOfType(value)) return value;
+            if (value is string s && s.Length == 0) return DBNull.Value;
+            try { return Convert.ChangeType(value, type); } catch (Exception) { return value; }
+        }
+    }
+
+    /// <summary>The views a grid control owns.</summary>
+    public class ViewRepositoryCollection : CollectionBase, IEnumerable<BaseView>
+    {
+        readonly GridControl owner;
+        internal ViewRepositoryCollection(GridControl owner) { this.owner = owner; }
+        public BaseView this[int index] => (BaseView)InnerList[index];
+        public void Add(BaseView view) { if (InnerList.Contains(view)) return; InnerList.Add(view); if (view.GridControl != owner) view.GridControl = owner; }
+        public void AddRange(BaseView[] views) { foreach (var v in views) Add(v); }
+        public bool Contains(BaseView view) => InnerList.Contains(view);
+        public void Remove(BaseView view) => InnerList.Remove(view);
+        IEnumerator<BaseView> IEnumerable<BaseView>.GetEnumerator() { foreach (BaseView v in InnerList) yield return v; }
+    }
+
+    /// <summary>The tree of detail levels (relation name to view).</summary>
+    public class GridLevelTree : GridLevelNode
+    {
+        internal GridLevelTree(GridControl grid) { }
+    }
+
+    public class GridLevelNode
+    {
+        public GridLevelNode() { Nodes = new GridLevelNodeCollection(); }
+        public string RelationName { get; set; } = "";
+        public BaseView LevelTemplate { get; set; }
+        public GridLevelNodeCollection Nodes { get; }
+    }
+
+    public class GridLevelNodeCollection : CollectionBase
+    {
+        public GridLevelNode this[int index] => (GridLevelNode)InnerList[index];
+        public GridLevelNode Add(string relationName, BaseView template) { var n = new GridLevelNode { RelationName = relationName, LevelTemplate = template }; InnerList.Add(n); return n; }
+        public void Add(GridLevelNode node) => InnerList.Add(node);
+        public void AddRange(GridLevelNode[] nodes) { foreach (var n in nodes) Add(n); }
+    }
+
+    /// <summary>The grid's record navigator: kept settings only.</summary>
+    public class ControlNavigator
+    {
+        public AppearanceObject Appearance { get; } = new AppearanceObject();
+        public Padding Margin { get; set; }
+        public string TextStringFormat { get; set; } = "";
+        public bool Visible { get; set; } = true;
+    }
+}

@@ -1,0 +1,51 @@
+// Stands in for DevExpress DevExpress.XtraGrid.Views.Grid.ViewInfo: what lies under a point of the grid, and the view's layout info.
+using System.Drawing;
+using DevExpress.XtraGrid.Columns;
+
+namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
+{
+    public enum GridHitTest { None, Row, RowCell, Column, ColumnPanel, RowIndicator, EmptyRow, GroupPanel, Footer, RowFooter, FilterPanel, VScrollBar, HScrollBar }
+
+    public class GridHitInfo
+    {
+        public GridHitInfo() { }
+        internal GridHitInfo(GridHitTest hitTest, int rowHandle, GridColumn column, Point hitPoint) { HitTest = hitTest; RowHandle = rowHandle; Column = column; HitPoint = hitPoint; }
+        public GridHitTest HitTest { get; } = GridHitTest.None;
+        public int RowHandle { get; } = GridControl.InvalidRowHandle;
+        public GridColumn Column { get; }
+        public Point HitPoint { get; }
+        public bool IsValid => HitTest != GridHitTest.None;
+        public bool InRow => HitTest == GridHitTest.Row || HitTest == GridHitTest.RowCell || HitTest == GridHitTest.RowIndicator;
+        public bool InRowCell => HitTest == GridHitTest.RowCell;
+        public bool InDataRow => InRow && RowHandle >= 0;
+        public bool InGroupRow => false;
+        public bool InColumn => HitTest == GridHitTest.Column;
+        public bool InColumnPanel => HitTest == GridHitTest.Column || HitTest == GridHitTest.ColumnPanel;
+        public bool InFooter => HitTest == GridHitTest.Footer;
+        public bool InGroupPanel => HitTest == GridHitTest.GroupPanel;
+        public bool InFilterPanel => HitTest == GridHitTest.FilterPanel;
+    }
+
+    public class GridViewInfo
+    {
+        readonly GridView view;
+        internal GridViewInfo(GridView view) { this.view = view; }
+        public Rectangle Bounds => view.GridControl?.ClientRectangle ?? Rectangle.Empty;
+        public GridColumnsInfo ColumnsInfo => new GridColumnsInfo(view);
+        public GridHitInfo CalcHitInfo(Point pt) => view.CalcHitInfo(pt);
+    }
+
+    public class GridColumnsInfo
+    {
+        readonly GridView view;
+        internal GridColumnsInfo(GridView view) { this.view = view; }
+        public GridColumnInfoArgs this[GridColumn column] => column == null ? null : new GridColumnInfoArgs(column, view.GridControl?.GetColumnBounds(column) ?? Rectangle.Empty);
+    }
+
+    public class GridColumnInfoArgs
+    {
+        internal GridColumnInfoArgs(GridColumn column, Rectangle bounds) { Column = column; Bounds = bounds; }
+        public GridColumn Column { get; }
+        public Rectangle Bounds { get; }
+    }
+}

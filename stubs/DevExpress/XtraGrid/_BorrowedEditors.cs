@@ -1,0 +1,34 @@
+// Stands in for DevExpress DevExpress.XtraEditors.Controls (borrowed until the editors stand-in provides these; delete on merge).
+namespace DevExpress.XtraEditors.Controls
+{
+    public enum ExceptionMode { DisplayError, ThrowException, NoAction, Ignore }
+    public enum EditorShowMode { Default, MouseDown, MouseUp, Click, MouseDownFocused }
+}
+
+namespace DevExpress.XtraEditors.Controls
+{
+    using System;
+    public class BaseContainerValidateEditorEventArgs : EventArgs
+    {
+        public BaseContainerValidateEditorEventArgs(object value) { Value = value; }
+        public object Value { get; set; }
+        public bool Valid { get; set; } = true;
+        public string ErrorText { get; set; } = "";
+    }
+    public delegate void BaseContainerValidateEditorEventHandler(object sender, BaseContainerValidateEditorEventArgs e);
+
+    public class InvalidValueExceptionEventArgs : EventArgs
+    {
+        public InvalidValueExceptionEventArgs(string errorText, object value) { ErrorText = errorText; Value = value; }
+        public string ErrorText { get; set; }
+        public object Value { get; }
+        public string WindowCaption { get; set; } = "Error";
+        public ExceptionMode ExceptionMode { get; set; } = ExceptionMode.DisplayError;
+    }
+    public delegate void InvalidValueExceptionEventHandler(object sender, InvalidValueExceptionEventArgs e);
+}
+
+namespace DevExpress.XtraEditors.Controls
+{
+    public enum CheckBoxStyle { Default, Standard, Radio, Custom, SvgCheckBox1, SvgToggle1 }
+}
