@@ -26,7 +26,7 @@ namespace DevExpress.XtraGrid
         readonly TextBox findBox;
         BaseView mainView;
         object dataSource;
-        int updateLock, syncing;
+        int updateLock, syncing, addingRow;
 
         public GridControl()
         {
@@ -113,7 +113,7 @@ namespace DevExpress.XtraGrid
             syncing++;
             try
             {
-                var cols = cv.VisibleColumnsList.ToList();
+                var cols = cv.ShownColumns.ToList();
                 if (!cols.SequenceEqual(shownColumns))
                 {
                     grid.Columns.Clear();
@@ -151,10 +151,11 @@ namespace DevExpress.XtraGrid
                         .Where(s => s.SummaryType != DevExpress.Data.SummaryItemType.None).Select(s => c.GetCaption() + ": " + s.GetDisplayText(s.SummaryValue))));
                 }
                 findBox.Visible = cv.OptionsFind.AlwaysVisible || (gv?.IsFindPanelVisible ?? false);
-                int count = cv.RowCount;
-                if (grid.RowCount != count)
+                bool allowAdd = gv != null && gv.OptionsView.NewItemRowPosition != NewItemRowPosition.None && editable && cv.OptionsBehavior.AllowAddRows;
+                int count = cv.RowCount + (allowAdd ? 1 : 0);
+                if (addingRow == 0 && (grid.RowCount != count || grid.AllowUserToAddRows != allowAdd))
                 {
-                    try { grid.RowCount = count; }
+                    try { if (grid.AllowUserToAddRows != allowAdd) grid.AllowUserToAddRows = allowAdd; grid.RowCount = count; }
                     catch (InvalidOperationException) { grid.CurrentCell = null; grid.RowCount = count; }
                 }
                 grid.Invalidate();
@@ -234,7 +235,7 @@ namespace DevExpress.XtraGrid
             grid.CellValueNeeded += (s, e) =>
             {
                 var cv = View; var c = ColumnAt(e.ColumnIndex);
-                if (cv == null || c == null) return;
+                if (cv == null || c == null || e.RowIndex >= cv.RowCount) return;
                 e.Value = grid.Columns[e.ColumnIndex] is DataGridViewCheckBoxColumn ? cv.GetRowCellValue(e.RowIndex, c) is true : (object)cv.GetRowCellDisplayText(e.RowIndex, c);
             };
             grid.CellValuePushed += (s, e) =>
@@ -243,6 +244,31 @@ namespace DevExpress.XtraGrid
                 if (cv == null || c == null) return;
                 cv.SetRowCellValue(e.RowIndex, c, ConvertTo(e.Value, c.ColumnType));
             };
+            grid.NewRowNeeded += (s, e) =>
+            {
+                addingRow++;
+                try { View?.AddNewRow(); } finally { addingRow--; }
+            };
+            grid.RowValidating += (s, e) =>
+            {
+                var cv = View;
+                if (cv == null || syncing > 0 || e.RowIndex != cv.FocusedRowHandle || !cv.FocusedRowModified) return;
+                if (!cv.UpdateCurrentRow()) e.Cancel = true;
+            };
+            grid.CancelRowEdit += (s, e) => View?.CancelUpdateCurrentRow();
+            grid.RowPrePaint += (s, e) => { var cv = View; if (cv != null && e.RowIndex < cv.RowCount) cv.OnRowShown(e.RowIndex); };
+            grid.CellPainting += (s, e) =>
+            {
+                if (!(mainView is GridView gv) || !gv.HasCustomDrawCell || e.RowIndex < 0 || e.RowIndex >= gv.RowCount) return;
+                var c = ColumnAt(e.ColumnIndex);
+                if (c == null) return;
+                var a = new AppearanceObject { ForeColor = e.CellStyle.ForeColor, BackColor = e.CellStyle.BackColor, Font = e.CellStyle.Font };
+                var args = new DevExpress.XtraGrid.Views.Base.RowCellCustomDrawEventArgs(e.Graphics, e.CellBounds, a, e.RowIndex, c, gv.GetRowCellValue(e.RowIndex, c), Convert.ToString(e.FormattedValue));
+                gv.RaiseCustomDrawCell(args);
+                e.Handled = args.Handled;
+            };
+            grid.CellClick += (s, e) => { if (e.RowIndex >= 0) View?.OnRowClicked(e.RowIndex, new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0), false); };
+            grid.CellDoubleClick += (s, e) => { if (e.RowIndex >= 0) View?.OnRowClicked(e.RowIndex, new MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0), true); };
             grid.CellFormatting += (s, e) =>
             {
                 var gv = mainView as GridView; var c = ColumnAt(e.ColumnIndex);

@@ -45,6 +45,8 @@ namespace DevExpress.XtraGrid
     }
 
     public enum SummaryMode { AllRows, Selection, Mixed }
+    public enum ColumnFilterMode { Value, DisplayText }
+    public enum ColumnSortMode { Default, Value, DisplayText, Custom }
 
     public class GridColumnSummaryItem : GridSummaryItem
     {

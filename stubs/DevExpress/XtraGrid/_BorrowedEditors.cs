@@ -32,3 +32,26 @@ namespace DevExpress.XtraEditors.Controls
 {
     public enum CheckBoxStyle { Default, Standard, Radio, Custom, SvgCheckBox1, SvgToggle1 }
 }
+
+namespace DevExpress.XtraEditors.Controls
+{
+    public enum BorderStyles { Default, NoBorder, Simple, Flat, HotFlat, UltraFlat, Style3D, Office2003 }
+}
+
+namespace DevExpress.XtraEditors
+{
+    public enum TileItemBorderVisibility { Auto, Always, Never }
+    public enum TileControlScrollMode { Default, ScrollBar, ScrollButtons, None, Touch }
+}
+
+namespace DevExpress.Utils.Html
+{
+    public class HtmlTemplate
+    {
+        public HtmlTemplate() { }
+        public HtmlTemplate(string template, string styles) { Template = template; Styles = styles; }
+        public string Name { get; set; } = "";
+        public string Template { get; set; } = "";
+        public string Styles { get; set; } = "";
+    }
+}

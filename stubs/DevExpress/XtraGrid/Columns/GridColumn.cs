@@ -84,8 +84,9 @@ namespace DevExpress.XtraGrid.Columns
         public OptionsColumn OptionsColumn { get; } = new OptionsColumn();
         public OptionsColumnFilter OptionsFilter { get; } = new OptionsColumnFilter();
         public FixedStyle Fixed { get; set; }
-        public ShowButtonModeEnum ShowButtonMode { get; set; }
-        public ColumnFilterMode FilterMode { get; set; }
+        public DevExpress.XtraGrid.Views.Base.ShowButtonModeEnum ShowButtonMode { get; set; }
+        public DevExpress.XtraGrid.ColumnFilterMode FilterMode { get; set; }
+        public DevExpress.XtraGrid.ColumnSortMode SortMode { get; set; }
 
         ColumnFilterInfo filterInfo = new ColumnFilterInfo();
         public ColumnFilterInfo FilterInfo { get => filterInfo; set { filterInfo = value ?? new ColumnFilterInfo(); view?.OnColumnFilterChanged(); } }
@@ -102,8 +103,10 @@ namespace DevExpress.XtraGrid.Columns
     }
 
     public enum FixedStyle { None, Left, Right }
-    public enum ShowButtonModeEnum { Default, ShowAlways, ShowForFocusedRow, ShowForFocusedCell, ShowOnlyInEditor }
+        /// <summary>Filter mode kept by column definitions built in code.</summary>
     public enum ColumnFilterMode { Value, DisplayText }
+    /// <summary>Fixed side kept by column definitions built in code.</summary>
+    public enum FixedKind { None, Left, Right }
 
     public class OptionsColumn
     {

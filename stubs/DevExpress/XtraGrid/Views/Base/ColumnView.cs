@@ -237,7 +237,12 @@ namespace DevExpress.XtraGrid.Views.Base
             LayoutChanged();
         }
 
-        public IEnumerable<GridColumn> VisibleColumnsList => Columns.Cast<GridColumn>().Where(c => c.Visible && c.VisibleIndex >= 0).OrderBy(c => c.VisibleIndex);
+        internal IEnumerable<GridColumn> VisibleColumnsList => Columns.Cast<GridColumn>().Where(c => c.Visible && c.VisibleIndex >= 0).OrderBy(c => c.VisibleIndex);
+        /// <summary>The columns the grid control shows, in order.</summary>
+        internal virtual IEnumerable<GridColumn> ShownColumns => VisibleColumnsList;
+        /// <summary>Called when the grid control paints a row, and when a row is clicked.</summary>
+        internal virtual void OnRowShown(int rowHandle) { }
+        internal virtual void OnRowClicked(int rowHandle, MouseEventArgs e, bool doubleClick) { }
         public GridColumnReadOnlyCollection VisibleColumns => new GridColumnReadOnlyCollection(VisibleColumnsList);
         public GridColumn GetVisibleColumn(int visibleIndex) => VisibleColumnsList.ElementAtOrDefault(visibleIndex);
 
@@ -363,6 +368,7 @@ namespace DevExpress.XtraGrid.Views.Base
                 if (!unboundValues.TryGetValue(item, out var d)) unboundValues[item] = d = new Dictionary<GridColumn, object>();
                 d[column] = value;
             }
+            modifiedRow = item;
             CellValueChanged?.Invoke(this, new CellValueChangedEventArgs(rowHandle, column, value));
             GridControl?.SyncView();
         }
@@ -376,6 +382,9 @@ namespace DevExpress.XtraGrid.Views.Base
             else props.Find(fieldName, true)?.SetValue(list[i], value);
             GridControl?.SyncView();
         }
+        /// <summary>True while the focused row has edits not yet committed by UpdateCurrentRow.</summary>
+        public bool FocusedRowModified => pendingNew != null || modifiedRow != null && ReferenceEquals(modifiedRow, GetFocusedRow());
+        object modifiedRow;
         public void SetFocusedRowCellValue(GridColumn column, object value) => SetRowCellValue(FocusedRowHandle, column, value);
         public void SetFocusedRowCellValue(string fieldName, object value) => SetRowCellValue(FocusedRowHandle, fieldName, value);
         public void SetFocusedValue(object value) => SetRowCellValue(FocusedRowHandle, FocusedColumn, value);
@@ -412,6 +421,7 @@ namespace DevExpress.XtraGrid.Views.Base
             }
         }
         public int TopRowIndex { get; set; }
+        public virtual DevExpress.XtraGrid.Views.Base.ViewInfo.BaseViewInfo GetViewInfo() => new DevExpress.XtraGrid.Views.Base.ViewInfo.BaseViewInfo(this);
         public void MoveFirst() => FocusedRowHandle = 0;
         public void MoveLast() => FocusedRowHandle = RowCount - 1;
         public void MoveNext() { if (FocusedRowHandle + 1 < RowCount) FocusedRowHandle = FocusedRowHandle + 1; }
@@ -510,6 +520,7 @@ namespace DevExpress.XtraGrid.Views.Base
                 ValidateRow(this, e);
                 if (!e.Valid) { ReportInvalid(h, row, e.ErrorText); return false; }
             }
+            modifiedRow = null;
             if (pendingNew != null) CommitPending();
             else RowUpdated?.Invoke(this, new RowObjectEventArgs(h, row));
             LayoutChanged();
@@ -638,7 +649,17 @@ namespace DevExpress.XtraGrid.Views.Base
         public void Clear() => view.ClearColumnsFilter();
         public void NonColumnFilter(string filter) => view.ActiveFilterString = filter;
         public void Add(GridColumn column, ColumnFilterInfo filter) { column.FilterInfo = filter; }
+        List<ViewColumnFilterInfo> Items => view.Columns.Cast<GridColumn>().Where(c => c.FilterInfo.FilterCriteria != null).Select(c => new ViewColumnFilterInfo(c, c.FilterInfo)).ToList();
+        public int Count => Items.Count;
+        public ViewColumnFilterInfo this[int index] => Items[index];
         public override string ToString() => view.ActiveFilterString;
+    }
+
+    public class ViewColumnFilterInfo
+    {
+        public ViewColumnFilterInfo(GridColumn column, ColumnFilterInfo filter) { Column = column; Filter = filter; }
+        public GridColumn Column { get; }
+        public ColumnFilterInfo Filter { get; }
     }
 
     public class ColumnViewOptionsBehavior
@@ -664,6 +685,7 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool CopyToClipboardWithColumnHeaders { get; set; } = true;
         public bool KeepGroupExpandedOnSorting { get; set; }
         public DevExpress.XtraEditors.Controls.EditorShowMode EditorShowMode { get; set; }
+        public DevExpress.XtraGrid.Views.Grid.GridEditingMode EditingMode { get; set; }
         public DevExpress.Utils.DefaultBoolean AllowAddRowsDefault { get; set; }
         public DevExpress.Utils.DefaultBoolean AllowSortAnimation { get; set; }
     }

@@ -166,4 +166,45 @@ namespace DevExpress.XtraGrid.Views.Grid
 namespace DevExpress.XtraGrid.Views.Base
 {
     public enum ScrollVisibility { Auto, Always, Never }
+    public enum ShowFilterPanelMode { Default, ShowAlways, Never }
+    public enum ShowButtonModeEnum { Default, ShowAlways, ShowForFocusedRow, ShowForFocusedCell, ShowOnlyInEditor }
+}
+
+namespace DevExpress.XtraGrid.Views.Base.ViewInfo
+{
+    /// <summary>A view's layout info: its bounds in the grid control.</summary>
+    public class BaseViewInfo
+    {
+        internal BaseViewInfo(BaseView view) { View = view; }
+        public BaseView View { get; }
+        public System.Drawing.Rectangle Bounds => View.GridControl?.ClientRectangle ?? System.Drawing.Rectangle.Empty;
+        public System.Drawing.Rectangle ClientBounds => Bounds;
+    }
+}
+
+namespace DevExpress.XtraGrid.Views.Grid
+{
+    public class MasterRowCanExpandEventArgs : CustomMasterRowEventArgs
+    {
+        public MasterRowCanExpandEventArgs(int rowHandle, int relationIndex) : base(rowHandle, relationIndex) { }
+        public bool Allow { get; set; } = true;
+    }
+    public delegate void MasterRowCanExpandEventHandler(object sender, MasterRowCanExpandEventArgs e);
+
+    public class EditFormValidateEditorEventArgs : DevExpress.XtraEditors.Controls.BaseContainerValidateEditorEventArgs
+    {
+        public EditFormValidateEditorEventArgs(GridColumn column, object value) : base(value) { Column = column; }
+        public GridColumn Column { get; }
+    }
+}
+
+namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
+{
+    public class GridGroupRowInfo
+    {
+        public int RowHandle { get; set; }
+        public string GroupText { get; set; } = "";
+        public GridColumn Column { get; set; }
+        public object EditValue { get; set; }
+    }
 }

@@ -16,10 +16,12 @@ namespace DevExpress.XtraGrid.Views.Grid
 {
     public class GridView : ColumnView
     {
-        public GridView() { GroupSummary = new GridGroupSummaryItemCollection(this); }
+        public GridView() { GroupSummary = new GridGroupSummaryItemCollection(this); OptionsView = CreateOptionsView(); Appearance = CreateAppearances(); }
+        internal virtual GridOptionsView CreateOptionsView() => new GridOptionsView();
+        internal virtual GridViewAppearances CreateAppearances() => new GridViewAppearances();
         public GridView(GridControl grid) : this() { GridControl = grid; }
 
-        public GridOptionsView OptionsView { get; } = new GridOptionsView();
+        public GridOptionsView OptionsView { get; }
         public GridOptionsCustomization OptionsCustomization { get; } = new GridOptionsCustomization();
         public GridOptionsPrint OptionsPrint { get; } = new GridOptionsPrint();
         public GridOptionsMenu OptionsMenu { get; } = new GridOptionsMenu();
@@ -28,7 +30,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         public GridOptionsNavigation OptionsNavigation { get; } = new GridOptionsNavigation();
         public GridOptionsClipboard OptionsClipboard { get; } = new GridOptionsClipboard();
         public GridOptionsEditForm OptionsEditForm { get; } = new GridOptionsEditForm();
-        public GridViewAppearances Appearance { get; } = new GridViewAppearances();
+        public GridViewAppearances Appearance { get; }
         public GridViewAppearances AppearancePrint { get; } = new GridViewAppearances();
         public GridViewAppearances PaintAppearance => Appearance;
         public GridGroupSummaryItemCollection GroupSummary { get; }
@@ -80,6 +82,10 @@ namespace DevExpress.XtraGrid.Views.Grid
         public event MasterRowEmptyEventHandler MasterRowEmpty;
         public event CustomMasterRowEventHandler MasterRowExpanded;
         public event CustomMasterRowEventHandler MasterRowCollapsed;
+        public event MasterRowCanExpandEventHandler MasterRowExpanding;
+        public event CustomMasterRowEventHandler MasterRowGetLevelDefaultView;
+        internal bool HasCustomDrawCell => CustomDrawCell != null;
+        internal void RaiseCustomDrawCell(RowCellCustomDrawEventArgs e) => CustomDrawCell?.Invoke(this, e);
 
         internal void RaiseRowCellStyle(RowCellStyleEventArgs e) => RowCellStyle?.Invoke(this, e);
         internal void RaiseRowStyle(RowStyleEventArgs e) => RowStyle?.Invoke(this, e);
@@ -103,7 +109,7 @@ namespace DevExpress.XtraGrid.Views.Grid
 
         public GridHitInfo CalcHitInfo(Point point) => GridControl?.CalcHitInfo(point) ?? new GridHitInfo();
         public GridHitInfo CalcHitInfo(int x, int y) => CalcHitInfo(new Point(x, y));
-        public GridViewInfo GetViewInfo() => new GridViewInfo(this);
+        public override DevExpress.XtraGrid.Views.Base.ViewInfo.BaseViewInfo GetViewInfo() => new GridViewInfo(this);
 
         public void ExpandAllGroups() { }
         public void CollapseAllGroups() { }
@@ -171,8 +177,8 @@ namespace DevExpress.XtraGrid.Views.Grid
     public enum GridMultiSelectMode { RowSelect, CellSelect, CheckBoxRowSelect }
     public enum NewItemRowPosition { None, Top, Bottom }
     public enum GroupFooterShowMode { Hidden, VisibleIfExpanded, VisibleAlways }
-    public enum ShowFilterPanelMode { Default, ShowAlways, Never }
-    public enum GridState { Normal, Editing, Selection, Sizing, Scrolling }
+        public enum GridState { Normal, Editing, Selection, Sizing, Scrolling }
+    public enum GridEditingMode { Default, Inplace, EditForm, EditFormInplace, EditFormInplaceHideCurrentRow }
 
     public class GridOptionsView
     {
@@ -193,7 +199,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         public int BestFitMaxRowCount { get; set; } = -1;
         public NewItemRowPosition NewItemRowPosition { get; set; }
         public GroupFooterShowMode GroupFooterShowMode { get; set; }
-        public ShowFilterPanelMode ShowFilterPanelMode { get; set; }
+        public DevExpress.XtraGrid.Views.Base.ShowFilterPanelMode ShowFilterPanelMode { get; set; }
         public GroupDrawMode GroupDrawMode { get; set; }
     }
     public enum GroupDrawMode { Default, Standard, Office, Office2003 }

@@ -26,11 +26,10 @@ namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
         public bool InFilterPanel => HitTest == GridHitTest.FilterPanel;
     }
 
-    public class GridViewInfo
+    public class GridViewInfo : DevExpress.XtraGrid.Views.Base.ViewInfo.BaseViewInfo
     {
         readonly GridView view;
-        internal GridViewInfo(GridView view) { this.view = view; }
-        public Rectangle Bounds => view.GridControl?.ClientRectangle ?? Rectangle.Empty;
+        internal GridViewInfo(GridView view) : base(view) { this.view = view; }
         public GridColumnsInfo ColumnsInfo => new GridColumnsInfo(view);
         public GridHitInfo CalcHitInfo(Point pt) => view.CalcHitInfo(pt);
     }
