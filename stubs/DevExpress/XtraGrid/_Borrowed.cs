@@ -158,3 +158,13 @@ namespace DevExpress.Utils.Menu
         IEnumerator<DXMenuItem> IEnumerable<DXMenuItem>.GetEnumerator() { foreach (DXMenuItem i in InnerList) yield return i; }
     }
 }
+
+namespace DevExpress.Utils.Localization
+{
+    /// <summary>Base of the localizers: maps an id to its display text.</summary>
+    public abstract class XtraLocalizer<T> where T : struct
+    {
+        public virtual string GetLocalizedString(T id) => DevExpress.XtraGrid.Localization.DefaultTexts.Get(id.ToString());
+        public virtual string Language => "English";
+    }
+}

@@ -426,7 +426,7 @@ namespace DevExpress.XtraTreeList
                 OnMouseDown(e);
                 if (e.Button != MouseButtons.Right || !OptionsMenu.EnableNodeMenu && !OptionsMenu.EnableColumnMenu) return;
                 var hit = CalcHitInfo(e.Location);
-                var menu = new DevExpress.XtraTreeList.Menu.TreeListMenu(this);
+                var menu = new DevExpress.XtraTreeList.Menu.TreeListMenu(this) { MenuType = hit.Node != null ? DevExpress.XtraTreeList.Menu.TreeListMenuType.Node : DevExpress.XtraTreeList.Menu.TreeListMenuType.User };
                 var args = new PopupMenuShowingEventArgs(menu, hit, e.Location);
                 PopupMenuShowing?.Invoke(this, args);
                 if (args.Allow && args.Menu != null && args.Menu.Items.Count > 0) args.Menu.ToContextMenu().Show(view, e.Location);

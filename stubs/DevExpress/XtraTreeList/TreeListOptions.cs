@@ -207,6 +207,7 @@ namespace DevExpress.XtraTreeList
     public class PopupMenuShowingEventArgs : EventArgs
     {
         public PopupMenuShowingEventArgs(DevExpress.XtraTreeList.Menu.TreeListMenu menu, TreeListHitInfo hitInfo, Point point) { Menu = menu; HitInfo = hitInfo; Point = point; }
+        public DevExpress.XtraTreeList.Menu.TreeListMenuType MenuType => Menu?.MenuType ?? DevExpress.XtraTreeList.Menu.TreeListMenuType.User;
         public DevExpress.XtraTreeList.Menu.TreeListMenu Menu { get; set; }
         public TreeListHitInfo HitInfo { get; }
         public Point Point { get; }
@@ -232,9 +233,18 @@ namespace DevExpress.XtraTreeList
 
 namespace DevExpress.XtraTreeList.Menu
 {
+    public enum TreeListMenuType { User, Column, Footer, RowFooter, Node, AutoFilter }
+
     public class TreeListMenu : DevExpress.Utils.Menu.DXPopupMenu
     {
         public TreeListMenu(TreeList treeList) { TreeList = treeList; }
         public TreeList TreeList { get; }
+        public TreeListMenuType MenuType { get; internal set; }
+        /// <summary>The menu item made for the given built-in command, if the menu has one.</summary>
+        public DevExpress.Utils.Menu.DXMenuItem Find(DevExpress.XtraTreeList.Localization.TreeListStringId id)
+        {
+            foreach (DevExpress.Utils.Menu.DXMenuItem i in Items) if (Equals(i.Tag, id)) return i;
+            return null;
+        }
     }
 }
