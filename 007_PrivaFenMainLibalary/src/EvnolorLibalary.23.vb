@@ -238,7 +238,7 @@ Partial Public Class EvnolorLibalary
             Try
                 Dim cs As String = SQLconn.ConnectionString
                 If Not String.IsNullOrWhiteSpace(cs) Then
-                    Dim conn As New Data.SqlClient.SqlConnection(cs)
+                    Dim conn As New SqlConnection(cs)
                     conn.Open()
                     _ambientConnection = conn
                     _ambientKey = cs
@@ -262,7 +262,7 @@ Partial Public Class EvnolorLibalary
     ' Close and dispose the ambient connection (if any) and reset depth/connection strings.
     Public Sub ResetAmbientConnection()
         _ambientDepth = 0
-        Dim conn As Data.SqlClient.SqlConnection = _ambientConnection
+        Dim conn As SqlConnection = _ambientConnection
         _ambientConnection = Nothing
         _ambientKey = Nothing
         If conn IsNot Nothing Then
