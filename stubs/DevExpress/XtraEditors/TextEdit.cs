@@ -1,0 +1,194 @@
+// Stands in for DevExpress.XtraEditors.TextEdit, MemoEdit and ButtonEdit: a TextBox inside an editor that keeps EditValue and Text in step.
+using System;
+using System.Drawing;
+using System.Windows.Forms;
+using DevExpress.Utils;
+using DevExpress.XtraEditors.Controls;
+using DevExpress.XtraEditors.Repository;
+
+namespace DevExpress.XtraEditors
+{
+    public class TextEdit : BaseEdit
+    {
+        private readonly TextBox box = new TextBox { BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle, Dock = DockStyle.Fill };
+        private bool typing;
+
+        public TextEdit()
+        {
+            Controls.Add(box);
+            Forward(box);
+            box.TextChanged += (s, e) => OnBoxTextChanged();
+        }
+        protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemTextEdit();
+        public new RepositoryItemTextEdit Properties => (RepositoryItemTextEdit)base.Properties;
+        /// <summary>The TextBox that takes the typing.</summary>
+        public TextBox MaskBox => box;
+        public Control Editor => box;
+
+        public override string Text { get => box.Text; set => box.Text = value ?? ""; }
+        public int SelectionStart { get => box.SelectionStart; set => box.SelectionStart = value; }
+        public int SelectionLength { get => box.SelectionLength; set => box.SelectionLength = value; }
+        public string SelectedText { get => box.SelectedText; set => box.SelectedText = value; }
+        public int TextLength => box.TextLength;
+        public bool CanUndo => box.CanUndo;
+        public override void SelectAll() => box.SelectAll();
+        public void Select(int start, int length) => box.Select(start, length);
+        public void DeselectAll() => box.DeselectAll();
+        public void ScrollToCaret() => box.ScrollToCaret();
+        public void Copy() => box.Copy();
+        public void Cut() => box.Cut();
+        public void Paste() => box.Paste();
+        public void Undo() => box.Undo();
+        public void AppendText(string text) => box.AppendText(text);
+        public override void SendKey(Keys key) { }
+
+        protected override void UpdateDisplayText(string text) { if (!typing && box.Text != text) box.Text = text; }
+
+        private void OnBoxTextChanged()
+        {
+            if (!DisplayUpdating)
+            {
+                typing = true;
+                try
+                {
+                    if (TryParseText(box.Text, out var value)) SetEditValue(ParseValue(value), false);
+                }
+                finally { typing = false; }
+            }
+            OnTextChanged(EventArgs.Empty);
+        }
+
+        /// <summary>Turns typed text into the edit value; false leaves the value as it is.</summary>
+        protected virtual bool TryParseText(string text, out object value)
+        {
+            value = text;
+            if (Properties.Mask.MaskType == Mask.MaskType.Numeric)
+            {
+                if (text.Length == 0) { value = null; return true; }
+                if (decimal.TryParse(text, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.CurrentCulture, out var d)) { value = d; return true; }
+                return false;
+            }
+            if (Properties.Mask.MaskType == Mask.MaskType.DateTime || Properties.Mask.MaskType == Mask.MaskType.DateTimeAdvancingCaret)
+            {
+                if (text.Length == 0) { value = null; return true; }
+                if (DateTime.TryParse(text, out var t)) { value = t; return true; }
+                return false;
+            }
+            return true;
+        }
+
+        protected override void ApplyProperties()
+        {
+            base.ApplyProperties();
+            var p = Properties;
+            box.ReadOnly = p.ReadOnly || (p is RepositoryItemButtonEdit b && b.TextEditStyle != TextEditStyles.Standard);
+            box.MaxLength = p.MaxLength > 0 ? p.MaxLength : 32767;
+            box.UseSystemPasswordChar = p.UseSystemPasswordChar;
+            box.PasswordChar = p.PasswordChar;
+            box.CharacterCasing = p.CharacterCasing;
+            box.Font = Font;
+            var h = p.Appearance.TextOptions.HAlignment;
+            box.TextAlign = h == HorzAlignment.Center ? HorizontalAlignment.Center : h == HorzAlignment.Far ? HorizontalAlignment.Right : HorizontalAlignment.Left;
+            if (p.Appearance.Options.UseForeColor && !p.Appearance.ForeColor.IsEmpty) box.ForeColor = p.Appearance.ForeColor;
+            if (p.Appearance.Options.UseBackColor && !p.Appearance.BackColor.IsEmpty) box.BackColor = p.Appearance.BackColor;
+            if (string.IsNullOrEmpty(ToolTip) == false) SharedTips.SetToolTip(box, ToolTip);
+        }
+
+        protected override void OnGotFocus(EventArgs e) { base.OnGotFocus(e); if (!box.Focused && box.CanFocus) box.Focus(); }
+        protected override void OnEnabledChanged(EventArgs e) { base.OnEnabledChanged(e); box.Enabled = Enabled; }
+        protected override void OnBackColorChanged(EventArgs e) { base.OnBackColorChanged(e); box.BackColor = BackColor; }
+        protected override void OnForeColorChanged(EventArgs e) { base.OnForeColorChanged(e); box.ForeColor = ForeColor; }
+        protected override void OnFontChanged(EventArgs e) { base.OnFontChanged(e); box.Font = Font; }
+        protected override void OnRightToLeftChanged(EventArgs e) { base.OnRightToLeftChanged(e); box.RightToLeft = RightToLeft; }
+        protected override void SetBoundsCore(int x, int y, int width, int height, BoundsSpecified specified)
+        {
+            if (Properties.AutoHeight && !(this is MemoEdit) && Dock != DockStyle.Fill && Dock != DockStyle.Left && Dock != DockStyle.Right)
+                height = Math.Max(box.PreferredHeight, 20);
+            base.SetBoundsCore(x, y, width, height, specified);
+        }
+    }
+
+    public class MemoEdit : TextEdit
+    {
+        public MemoEdit()
+        {
+            MaskBox.Multiline = true;
+            MaskBox.AcceptsReturn = true;
+            MaskBox.ScrollBars = ScrollBars.Vertical;
+            Size = new Size(100, 96);
+        }
+        protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemMemoEdit();
+        public new RepositoryItemMemoEdit Properties => (RepositoryItemMemoEdit)base.Properties;
+        public string[] Lines { get => MaskBox.Lines; set => MaskBox.Lines = value; }
+        protected override void ApplyProperties()
+        {
+            base.ApplyProperties();
+            MaskBox.WordWrap = Properties.WordWrap;
+            MaskBox.ScrollBars = Properties.ScrollBars;
+            MaskBox.AcceptsReturn = Properties.AcceptsReturn;
+            MaskBox.AcceptsTab = Properties.AcceptsTab;
+        }
+    }
+
+    public class ButtonEdit : TextEdit
+    {
+        private readonly FlowLayoutPanel buttonsPanel = new FlowLayoutPanel { Dock = DockStyle.Right, AutoSize = true, WrapContents = false, Margin = Padding.Empty, Padding = Padding.Empty };
+        public event ButtonPressedEventHandler ButtonClick;
+        public event ButtonPressedEventHandler ButtonPressed;
+
+        public ButtonEdit()
+        {
+            Controls.Add(buttonsPanel);
+            Controls.SetChildIndex(buttonsPanel, 1);
+            RebuildButtons();
+        }
+        protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemButtonEdit();
+        public new RepositoryItemButtonEdit Properties => (RepositoryItemButtonEdit)base.Properties;
+
+        /// <summary>Presses one of the editor's buttons: ButtonPressed then ButtonClick (here and on the repository item).</summary>
+        public virtual void PerformClick(EditorButton button)
+        {
+            if (button == null) return;
+            var e = new ButtonPressedEventArgs(button);
+            ButtonPressed?.Invoke(this, e);
+            ButtonClick?.Invoke(this, e);
+            Properties.RaiseButtonClick(this, e);
+        }
+
+        protected override void ApplyProperties() { base.ApplyProperties(); RebuildButtons(); }
+
+        private void RebuildButtons()
+        {
+            if (buttonsPanel == null) return;
+            buttonsPanel.Controls.Clear();
+            foreach (var b in Properties.Buttons)
+            {
+                if (!b.Visible) continue;
+                var btn = new Button { Text = Glyph(b), Enabled = b.Enabled, Width = b.Width > 0 ? b.Width : 20, Height = 20, Margin = Padding.Empty, FlatStyle = FlatStyle.Flat, TabStop = false, Tag = b };
+                if (!string.IsNullOrEmpty(b.ToolTip)) SharedTips.SetToolTip(btn, b.ToolTip);
+                var eb = b;
+                btn.Click += (s, e) => PerformClick(eb);
+                buttonsPanel.Controls.Add(btn);
+            }
+        }
+
+        private static string Glyph(EditorButton b)
+        {
+            if (!string.IsNullOrEmpty(b.Caption)) return b.Caption;
+            switch (b.Kind)
+            {
+                case ButtonPredefines.Combo: case ButtonPredefines.DropDown: case ButtonPredefines.Down: case ButtonPredefines.SpinDown: return "▾";
+                case ButtonPredefines.Up: case ButtonPredefines.SpinUp: return "▴";
+                case ButtonPredefines.Ellipsis: return "…";
+                case ButtonPredefines.Plus: return "+";
+                case ButtonPredefines.Minus: return "-";
+                case ButtonPredefines.Delete: case ButtonPredefines.Clear: case ButtonPredefines.Close: return "×";
+                case ButtonPredefines.OK: return "✓";
+                case ButtonPredefines.Search: return "?";
+                case ButtonPredefines.Right: case ButtonPredefines.SpinRight: return "›";
+                case ButtonPredefines.Left: case ButtonPredefines.SpinLeft: return "‹";
+                default: return "";
+            }
+        }
+    }
+}
