@@ -42,6 +42,11 @@ namespace TaldeTra
         private TALLETRA_ATTACHCALLBAK attachCallback;
         private TALLETRA_IDCARDCHANGECALLBACK IdcardReadCallBack;
         /// <summary>
+        /// Set when taldeTra.dll is not installed: the form then lists no device and calls no driver
+        /// function again.
+        /// </summary>
+        private bool driverMissing;
+        /// <summary>
         /// The save folder is created here so SavePath always starts pointing to an existing
         /// directory. init() runs only after InitializeComponent because it needs the control
         /// handles.
@@ -63,7 +68,15 @@ namespace TaldeTra
                 Directory.CreateDirectory(pictureDir);
             }
             SavePath.Text = pictureDir;
-            init();
+            try
+            {
+                init();
+            }
+            catch (Exception ex) when (ex is DllNotFoundException || ex is EntryPointNotFoundException)
+            {
+                driverMissing = true;
+                Reset();
+            }
         }
 
         /// <summary>
@@ -415,6 +428,7 @@ namespace TaldeTra
         /// </summary>
         private void Form1_FormClosing(object sender, FormClosingEventArgs e)
         {
+            if (driverMissing) return;
             //Close Video
             closeVideo_Click(new object(), new EventArgs());
 
@@ -911,7 +925,7 @@ namespace TaldeTra
         {
             FilesPathDT = new System.Data.DataTable();
             FilesPathDT.Columns.Add("FilePath", typeof(string));
-            var ThembCount = TaldeTra.TalletraThumbnail_GetCount(m_hThumb);
+            var ThembCount = driverMissing ? 0 : TaldeTra.TalletraThumbnail_GetCount(m_hThumb);
             for (int i = 0; i < ThembCount; i++)
             {
                 string FileName = TaldeTra.TalletraThumbnail_GetFileName(m_hThumb, i);
