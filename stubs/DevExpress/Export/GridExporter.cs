@@ -14,6 +14,7 @@ using DevExpress.XtraGrid.Views.Base;
 namespace DevExpress.Export
 {
     public enum ExportType { Default, DataAware, WYSIWYG }
+    public enum PasteMode { Default, Append, Update }
     enum ExportFormat { Xlsx, Csv, Html, Text }
 
     static class GridExporter

@@ -212,6 +212,34 @@ namespace DevExpress.XtraGrid
             return i < 0 ? Rectangle.Empty : grid.GetColumnDisplayRectangle(i, false);
         }
 
+        internal int FirstShownRow
+        {
+            get => Math.Max(0, grid.FirstDisplayedScrollingRowIndex);
+            set { if (value >= 0 && value < grid.RowCount) try { grid.FirstDisplayedScrollingRowIndex = value; } catch (InvalidOperationException) { } }
+        }
+        internal int NewItemRowIndex => grid.AllowUserToAddRows ? grid.RowCount - 1 : -1;
+        internal int ColumnHeaderHeight => grid.ColumnHeadersVisible ? grid.ColumnHeadersHeight : 0;
+        internal Rectangle GetRowsArea()
+        {
+            var r = grid.DisplayRectangle;
+            int top = ColumnHeaderHeight;
+            return new Rectangle(r.Left, r.Top + top, r.Width, Math.Max(0, r.Height - top));
+        }
+        internal List<GridRowInfo> GetRowsInfo()
+        {
+            var result = new List<GridRowInfo>();
+            int count = View?.RowCount ?? 0;
+            int first = Math.Max(0, grid.FirstDisplayedScrollingRowIndex);
+            for (int i = first; i < grid.RowCount; i++)
+            {
+                var b = grid.GetRowDisplayRectangle(i, false);
+                if (b.IsEmpty) break;
+                var ind = grid.RowHeadersVisible ? new Rectangle(b.Left, b.Top, grid.RowHeadersWidth, b.Height) : Rectangle.Empty;
+                result.Add(new GridRowInfo(i < count ? i : NewItemRowHandle, i, b, ind));
+            }
+            return result;
+        }
+
         internal GridHitInfo CalcHitInfo(Point p)
         {
             var h = grid.HitTest(p.X, p.Y);
@@ -356,6 +384,14 @@ namespace DevExpress.XtraGrid
                 mainView?.RaiseMouseDown(e);
                 OnMouseDown(e);
                 if (e.Button == MouseButtons.Right) ShowViewMenu(e.Location);
+            };
+            grid.MouseWheel += (s, e) => { mainView?.RaiseMouseWheel(e); OnMouseWheel(e); };
+            grid.Scroll += (s, e) => { if (e.ScrollOrientation == ScrollOrientation.VerticalScroll) (mainView as GridView)?.RaiseTopRowChanged(grid.FirstDisplayedScrollingRowIndex); };
+            grid.CellErrorTextNeeded += (s, e) => { if (mainView is GridView gv && e.RowIndex >= 0) e.ErrorText = gv.GetCellError(e.RowIndex, ColumnAt(e.ColumnIndex)); };
+            grid.Paint += (s, e) =>
+            {
+                if (!(mainView is GridView gv) || !gv.HasEmptyForeground || gv.RowCount > 0) return;
+                gv.RaiseCustomDrawEmptyForeground(new DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs(e.Graphics, GetRowsArea(), new AppearanceObject()));
             };
             grid.MouseUp += (s, e) => { mainView?.RaiseMouseUp(e); OnMouseUp(e); };
             grid.MouseMove += (s, e) => { mainView?.RaiseMouseMove(e); OnMouseMove(e); };

@@ -55,3 +55,8 @@ namespace DevExpress.Utils.Html
         public string Styles { get; set; } = "";
     }
 }
+
+namespace DevExpress.XtraEditors.DXErrorProvider
+{
+    public enum ErrorType { None, Default, Information, Warning, Critical, User1, User2, User3, User4, User5, User6, User7, User8, User9 }
+}

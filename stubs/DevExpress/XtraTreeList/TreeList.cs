@@ -86,6 +86,23 @@ namespace DevExpress.XtraTreeList
         public event EventHandler DataSourceChanged;
         public event EventHandler ColumnPositionChanged;
         public event LayoutAllowEventHandler BeforeLoadLayout;
+        public event EventHandler SelectionChanged;
+        public event CustomDrawNodeButtonEventHandler CustomDrawNodeButton;
+        public DevExpress.XtraTreeList.ViewInfo.TreeListViewInfo ViewInfo => new DevExpress.XtraTreeList.ViewInfo.TreeListViewInfo(this);
+        internal void RaiseSelectionChanged() => SelectionChanged?.Invoke(this, EventArgs.Empty);
+        public void RefreshCell(TreeListNode node, TreeListColumn column) => RefreshShown();
+        public void RefreshNode(TreeListNode node) => RefreshShown();
+        /// <summary>Moves the node (with its children) under the destination node, or to the root when that is null.</summary>
+        public bool MoveNode(TreeListNode sourceNode, TreeListNode destinationNode)
+        {
+            if (sourceNode == null || sourceNode == destinationNode || (destinationNode != null && destinationNode.HasAsParent(sourceNode))) return false;
+            (sourceNode.ParentNode?.Nodes ?? Nodes).RemoveInternal(sourceNode);
+            sourceNode.ParentNode = destinationNode;
+            (destinationNode?.Nodes ?? Nodes).AddInternal(sourceNode);
+            if (sourceNode.dataRow != null && destinationNode?.dataRow != null) SetNodeValue(sourceNode, null, Prop(destinationNode.dataRow, KeyFieldName), ParentFieldName);
+            RefreshShown();
+            return true;
+        }
 
         // ---- data ----
         public object DataSource
@@ -451,8 +468,8 @@ namespace DevExpress.XtraTreeList
         internal TreeListMultiSelection(TreeList owner) { this.owner = owner; }
         public int Count => items.Count;
         public TreeListNode this[int index] => items[index];
-        public void Add(TreeListNode node) { if (node != null && !items.Contains(node)) items.Add(node); }
-        public void Remove(TreeListNode node) => items.Remove(node);
+        public void Add(TreeListNode node) { if (node != null && !items.Contains(node)) { items.Add(node); owner.RaiseSelectionChanged(); } }
+        public void Remove(TreeListNode node) { if (items.Remove(node)) owner.RaiseSelectionChanged(); }
         public bool Contains(TreeListNode node) => items.Contains(node);
         public void Clear() => items.Clear();
         internal void ClearInternal() => items.Clear();

@@ -73,6 +73,7 @@ namespace DevExpress.XtraTreeList
         public bool PrintFilledTreeIndent { get; set; }
         public bool PrintTreeButtons { get; set; } = true;
         public bool UsePrintStyles { get; set; } = true;
+        public void Assign(TreeListOptionsPrint source) { PrintFilledTreeIndent = source.PrintFilledTreeIndent; PrintTreeButtons = source.PrintTreeButtons; UsePrintStyles = source.UsePrintStyles; }
     }
 
     public class TreeListOptionsMenu
@@ -215,6 +216,15 @@ namespace DevExpress.XtraTreeList
     }
     public delegate void PopupMenuShowingEventHandler(object sender, PopupMenuShowingEventArgs e);
 
+    public class CustomDrawNodeButtonEventArgs : NodeEventArgs
+    {
+        public CustomDrawNodeButtonEventArgs(TreeListNode node, Rectangle bounds, bool expanded) : base(node) { Bounds = bounds; Expanded = expanded; }
+        public Rectangle Bounds { get; }
+        public bool Expanded { get; }
+        public bool Handled { get; set; }
+    }
+    public delegate void CustomDrawNodeButtonEventHandler(object sender, CustomDrawNodeButtonEventArgs e);
+
     public class CalcNodeHeightEventArgs : NodeEventArgs
     {
         public CalcNodeHeightEventArgs(TreeListNode node, int height) : base(node) { NodeHeight = height; }
@@ -246,5 +256,23 @@ namespace DevExpress.XtraTreeList.Menu
             foreach (DevExpress.Utils.Menu.DXMenuItem i in Items) if (Equals(i.Tag, id)) return i;
             return null;
         }
+    }
+}
+
+namespace DevExpress.XtraTreeList.ViewInfo
+{
+    public class TreeListViewInfo
+    {
+        readonly TreeList treeList;
+        internal TreeListViewInfo(TreeList treeList) { this.treeList = treeList; }
+        public Rectangle Bounds => treeList.ClientRectangle;
+        public ColumnInfo GetColumnInfo(DevExpress.XtraTreeList.Columns.TreeListColumn column) => column == null ? null : new ColumnInfo(column, treeList.ClientRectangle);
+    }
+
+    public class ColumnInfo
+    {
+        internal ColumnInfo(DevExpress.XtraTreeList.Columns.TreeListColumn column, Rectangle bounds) { Column = column; Bounds = bounds; }
+        public DevExpress.XtraTreeList.Columns.TreeListColumn Column { get; }
+        public Rectangle Bounds { get; }
     }
 }

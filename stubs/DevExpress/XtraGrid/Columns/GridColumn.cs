@@ -149,6 +149,9 @@ namespace DevExpress.XtraGrid.Columns
         public ColumnFilterInfo(DevExpress.Data.Filtering.CriteriaOperator criteria) { FilterCriteria = criteria; }
         public DevExpress.Data.Filtering.CriteriaOperator FilterCriteria { get; }
         public string FilterString => DevExpress.Data.Filtering.CriteriaOperator.ToString(FilterCriteria);
+        /// <summary>The compared value when the filter is a single comparison.</summary>
+        public object Value => (FilterCriteria as DevExpress.Data.Filtering.BinaryOperator)?.RightOperand is DevExpress.Data.Filtering.OperandValue v ? v.Value
+            : ((FilterCriteria as DevExpress.Data.Filtering.FunctionOperator)?.Operands.Count > 1 ? ((FilterCriteria as DevExpress.Data.Filtering.FunctionOperator).Operands[1] as DevExpress.Data.Filtering.OperandValue)?.Value : null);
         public static ColumnFilterInfo Empty => new ColumnFilterInfo();
     }
 

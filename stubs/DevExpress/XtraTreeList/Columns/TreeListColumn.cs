@@ -30,6 +30,7 @@ namespace DevExpress.XtraTreeList.Columns
         public TreeListOptionsColumn OptionsColumn { get; } = new TreeListOptionsColumn();
         public TreeListOptionsColumnFilter OptionsFilter { get; } = new TreeListOptionsColumnFilter();
         public DevExpress.XtraTreeList.Data.UnboundColumnType UnboundType { get; set; }
+        public DevExpress.XtraTreeList.Data.UnboundColumnType UnboundDataType { get => UnboundType; set => UnboundType = value; }
         public string UnboundExpression { get; set; } = "";
         public DevExpress.XtraGrid.Columns.ColumnFilterMode FilterMode { get; set; }
         public DevExpress.Data.ColumnSortOrder SortOrder { get; set; }
@@ -75,6 +76,9 @@ namespace DevExpress.XtraTreeList.Columns
     {
         readonly TreeList owner;
         internal TreeListColumnCollection(TreeList owner) { this.owner = owner; }
+        public event CollectionChangeEventHandler CollectionChanged;
+        protected override void OnInsertComplete(int index, object value) => CollectionChanged?.Invoke(this, new CollectionChangeEventArgs(CollectionChangeAction.Add, value));
+        protected override void OnRemoveComplete(int index, object value) => CollectionChanged?.Invoke(this, new CollectionChangeEventArgs(CollectionChangeAction.Remove, value));
         public TreeListColumn this[int index] => (TreeListColumn)InnerList[index];
         public TreeListColumn this[string fieldName] => ColumnByFieldName(fieldName);
         public TreeListColumn Add() { var c = new TreeListColumn(); Add(c); return c; }

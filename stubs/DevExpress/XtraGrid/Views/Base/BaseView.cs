@@ -30,6 +30,8 @@ namespace DevExpress.XtraGrid.Views.Base
         public event MouseEventHandler MouseDown;
         public event MouseEventHandler MouseUp;
         public event MouseEventHandler MouseMove;
+        public event MouseEventHandler MouseWheel;
+        internal void RaiseMouseWheel(MouseEventArgs e) => MouseWheel?.Invoke(this, e);
         public event EventHandler GotFocus;
         public event EventHandler LostFocus;
 

@@ -702,6 +702,7 @@ namespace DevExpress.XtraGrid.Views.Base
         public DevExpress.XtraGrid.Views.Grid.GridMultiSelectMode MultiSelectMode { get; set; }
         public int CheckBoxSelectorColumnWidth { get; set; }
         public bool ShowCheckBoxSelectorInColumnHeader { get; set; }
+        public DevExpress.Utils.DefaultBoolean AllowContentSelection { get; set; }
         public bool ResetSelectionClickOutsideCheckboxSelector { get; set; }
     }
 

@@ -102,6 +102,25 @@ namespace DevExpress.XtraGrid.Views.Base
         public void DefaultDraw() { }
     }
 
+    public delegate void CustomDrawEventHandler(object sender, CustomDrawEventArgs e);
+
+    public class RowObjectCustomDrawEventArgs : CustomDrawEventArgs
+    {
+        public RowObjectCustomDrawEventArgs(Graphics graphics, Rectangle bounds, AppearanceObject appearance, int rowHandle, object info)
+            : base(graphics, bounds, appearance) { RowHandle = rowHandle; Info = info; }
+        public int RowHandle { get; }
+        public object Info { get; }
+    }
+    public delegate void RowObjectCustomDrawEventHandler(object sender, RowObjectCustomDrawEventArgs e);
+
+    /// <summary>A cell of a view: row handle and column.</summary>
+    public class GridCell
+    {
+        public GridCell(int rowHandle, GridColumn column) { RowHandle = rowHandle; Column = column; }
+        public int RowHandle { get; }
+        public GridColumn Column { get; }
+    }
+
     public class RowCellCustomDrawEventArgs : CustomDrawEventArgs
     {
         public RowCellCustomDrawEventArgs(Graphics graphics, Rectangle bounds, AppearanceObject appearance, int rowHandle, GridColumn column, object cellValue, string displayText)

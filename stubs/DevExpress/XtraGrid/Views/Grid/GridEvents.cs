@@ -117,6 +117,7 @@ namespace DevExpress.XtraGrid.Views.Grid
     public class GridMenuItemClickEventArgs : EventArgs
     {
         public GridMenuItemClickEventArgs(GridColumn column, GridMenuType menuType, object item) { Column = column; MenuType = menuType; Item = item; }
+        public GridSummaryItem SummaryItem { get; set; }
         public GridColumn Column { get; }
         public GridMenuType MenuType { get; }
         public object Item { get; }

@@ -83,6 +83,16 @@ namespace DevExpress.XtraGrid.Views.Grid
         public event CustomMasterRowEventHandler MasterRowExpanded;
         public event CustomMasterRowEventHandler MasterRowCollapsed;
         public event MasterRowCanExpandEventHandler MasterRowExpanding;
+        public event CustomDrawEventHandler CustomDrawEmptyForeground;
+        public event RowObjectCustomDrawEventHandler CustomDrawGroupRow;
+        public event EventHandler TopRowChanged;
+        public event EventHandler Layout;
+        public event EventHandler ColumnChanged;
+        internal void RaiseCustomDrawEmptyForeground(CustomDrawEventArgs e) => CustomDrawEmptyForeground?.Invoke(this, e);
+        internal bool HasEmptyForeground => CustomDrawEmptyForeground != null;
+        internal void RaiseTopRowChanged(int top) { TopRowIndex = top; TopRowChanged?.Invoke(this, EventArgs.Empty); }
+        public override void LayoutChanged() { base.LayoutChanged(); if (!IsLocked) Layout?.Invoke(this, EventArgs.Empty); }
+        internal override void OnColumnAdded(GridColumn column) { base.OnColumnAdded(column); ColumnChanged?.Invoke(this, EventArgs.Empty); }
         public event CustomMasterRowEventHandler MasterRowGetLevelDefaultView;
         internal bool HasCustomDrawCell => CustomDrawCell != null;
         internal void RaiseCustomDrawCell(RowCellCustomDrawEventArgs e) => CustomDrawCell?.Invoke(this, e);
@@ -105,6 +115,85 @@ namespace DevExpress.XtraGrid.Views.Grid
             InvalidValueException?.Invoke(this, x);
             if (x.ExceptionMode == DevExpress.XtraEditors.Controls.ExceptionMode.DisplayError) MessageBox.Show(x.ErrorText, x.WindowCaption);
             return false;
+        }
+
+        public GridOptionsScrollAnnotations OptionsScrollAnnotations { get; } = new GridOptionsScrollAnnotations();
+        public DevExpress.XtraEditors.Controls.BorderStyles BorderStyle { get; set; }
+        public int RowSeparatorHeight { get; set; }
+        public GridColumnReadOnlyCollection GroupedColumns => new GridColumnReadOnlyCollection(Columns.Cast<GridColumn>().Where(c => c.GroupIndex >= 0).OrderBy(c => c.GroupIndex));
+        public bool IsFocusedView => GridControl?.FocusedView == this;
+        public int GetFocusedDataSourceRowIndex() => GetDataSourceRowIndex(FocusedRowHandle);
+        public object GetGroupRowValue(int rowHandle) => null;
+        public object GetGroupRowValue(int rowHandle, GridColumn column) => null;
+        public int GetChildRowHandle(int rowHandle, int childIndex) => GridControl.InvalidRowHandle;
+        public int GetDataRowHandleByGroupRowHandle(int groupRowHandle) => groupRowHandle;
+        public void InvalidateRows() => GridControl?.SyncView();
+        public void InvalidateRow(int rowHandle) => GridControl?.SyncView();
+        public void InvalidateRowCell(int rowHandle, GridColumn column) => GridControl?.SyncView();
+        public void ShowEditorByKeyPress(KeyPressEventArgs e) => ShowEditor();
+        public void BeginSort() => BeginUpdate();
+        public void EndSort() { EndUpdate(); RaiseEndSorting(); }
+        public void BeginSelection() => BeginUpdate();
+        public void EndSelection() => EndUpdate();
+
+        // ---- master rows: details are not shown here, so rows only keep their expanded flag ----
+        readonly HashSet<object> expandedMasters = new HashSet<object>();
+        public bool GetMasterRowExpanded(int rowHandle) { var r = GetRow(rowHandle); return r != null && expandedMasters.Contains(r); }
+        public void ExpandMasterRow(int rowHandle) => ExpandMasterRow(rowHandle, 0);
+        public void ExpandMasterRow(int rowHandle, int relationIndex)
+        {
+            var r = GetRow(rowHandle);
+            if (r == null || expandedMasters.Contains(r)) return;
+            var e = new MasterRowCanExpandEventArgs(rowHandle, relationIndex);
+            MasterRowExpanding?.Invoke(this, e);
+            if (!e.Allow) return;
+            expandedMasters.Add(r);
+            MasterRowExpanded?.Invoke(this, new CustomMasterRowEventArgs(rowHandle, relationIndex));
+        }
+        public void CollapseMasterRow(int rowHandle) => CollapseMasterRow(rowHandle, 0);
+        public void CollapseMasterRow(int rowHandle, int relationIndex)
+        {
+            var r = GetRow(rowHandle);
+            if (r != null && expandedMasters.Remove(r)) MasterRowCollapsed?.Invoke(this, new CustomMasterRowEventArgs(rowHandle, relationIndex));
+        }
+        public BaseView GetDetailView(int rowHandle, int relationIndex) => null;
+
+        // ---- column errors of the focused row ----
+        readonly Dictionary<GridColumn, string> columnErrors = new Dictionary<GridColumn, string>();
+        object errorRow;
+        public void SetColumnError(GridColumn column, string errorText) => SetColumnError(column, errorText, DevExpress.XtraEditors.DXErrorProvider.ErrorType.Default);
+        public void SetColumnError(GridColumn column, string errorText, DevExpress.XtraEditors.DXErrorProvider.ErrorType type)
+        {
+            var row = GetFocusedRow();
+            if (!ReferenceEquals(row, errorRow)) { columnErrors.Clear(); errorRow = row; }
+            if (column == null) return;
+            if (string.IsNullOrEmpty(errorText)) columnErrors.Remove(column); else columnErrors[column] = errorText;
+            GridControl?.SyncView();
+        }
+        public string GetColumnError(GridColumn column) => ReferenceEquals(GetFocusedRow(), errorRow) && column != null && columnErrors.TryGetValue(column, out var t) ? t : "";
+        public bool HasColumnErrors => ReferenceEquals(GetFocusedRow(), errorRow) && columnErrors.Count > 0;
+        public void ClearColumnErrors() { columnErrors.Clear(); GridControl?.SyncView(); }
+        internal string GetCellError(int rowHandle, GridColumn column) => column != null && errorRow != null && ReferenceEquals(GetRow(rowHandle), errorRow) && columnErrors.TryGetValue(column, out var t) ? t : "";
+
+        // ---- cell selection ----
+        readonly HashSet<(object, GridColumn)> selectedCells = new HashSet<(object, GridColumn)>();
+        public GridCell[] GetSelectedCells()
+        {
+            if (OptionsSelection.MultiSelectMode != GridMultiSelectMode.CellSelect)
+                return GetSelectedRows().SelectMany(h => VisibleColumnsList.Select(c => new GridCell(h, c))).ToArray();
+            var result = new List<GridCell>();
+            for (int h = 0; h < RowCount; h++) { var r = GetRow(h); foreach (var c in VisibleColumnsList) if (selectedCells.Contains((r, c))) result.Add(new GridCell(h, c)); }
+            return result.ToArray();
+        }
+        public bool IsCellSelected(int rowHandle, GridColumn column) => selectedCells.Contains((GetRow(rowHandle), column)) || OptionsSelection.MultiSelectMode != GridMultiSelectMode.CellSelect && IsRowSelected(rowHandle);
+        public void SelectCell(int rowHandle, GridColumn column) { var r = GetRow(rowHandle); if (r != null && column != null) selectedCells.Add((r, column)); }
+        public void UnselectCell(int rowHandle, GridColumn column) => selectedCells.Remove((GetRow(rowHandle), column));
+        public void SelectCells(int startRowHandle, GridColumn startColumn, int endRowHandle, GridColumn endColumn)
+        {
+            var cols = VisibleColumnsList.ToList();
+            int c1 = cols.IndexOf(startColumn), c2 = cols.IndexOf(endColumn);
+            for (int h = Math.Min(startRowHandle, endRowHandle); h <= Math.Max(startRowHandle, endRowHandle); h++)
+                for (int c = Math.Min(c1, c2); c >= 0 && c <= Math.Max(c1, c2); c++) SelectCell(h, cols[c]);
         }
 
         public GridHitInfo CalcHitInfo(Point point) => GridControl?.CalcHitInfo(point) ?? new GridHitInfo();
@@ -284,7 +373,14 @@ namespace DevExpress.XtraGrid.Views.Grid
     public class GridOptionsClipboard
     {
         public DefaultBoolean AllowCopy { get; set; }
-        public DefaultBoolean PasteMode { get; set; }
+        public DevExpress.Export.PasteMode PasteMode { get; set; }
+    }
+
+    public class GridOptionsScrollAnnotations
+    {
+        public DefaultBoolean ShowSelectedRows { get; set; }
+        public DefaultBoolean ShowFocusedRow { get; set; }
+        public DefaultBoolean ShowErrors { get; set; }
     }
 
     public class GridOptionsEditForm

@@ -16,6 +16,8 @@ namespace DevExpress.XtraGrid.Views.Items
 
         public HtmlTemplate HtmlTemplate { get; } = new HtmlTemplate();
         public int TopRowPixel { get; set; }
+        public object HtmlImages { get; set; }
+        public DevExpress.XtraEditors.Controls.BorderStyles BorderStyle { get; set; }
         public bool IsLastVisibleRow => FocusedRowHandle == RowCount - 1;
 
         public event QueryItemTemplateEventHandler QueryItemTemplate;

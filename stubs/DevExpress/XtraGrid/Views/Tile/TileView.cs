@@ -127,12 +127,15 @@ namespace DevExpress.XtraGrid.Views.Tile
 
 namespace DevExpress.XtraGrid.Views.Tile.ViewInfo
 {
+    public enum TileControlHitTest { None, Item, Group, Control }
+
     public class TileViewHitInfo
     {
         internal TileViewHitInfo(int rowHandle, GridColumn column) { RowHandle = rowHandle; Column = column; }
         public int RowHandle { get; }
         public GridColumn Column { get; }
         public bool InItem => RowHandle >= 0;
+        public TileControlHitTest HitTest => InItem ? TileControlHitTest.Item : TileControlHitTest.None;
         public bool IsValid => InItem;
     }
 }

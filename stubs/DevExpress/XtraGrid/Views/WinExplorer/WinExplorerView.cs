@@ -22,6 +22,10 @@ namespace DevExpress.XtraGrid.Views.WinExplorer
         public WinExplorerViewAppearances Appearance { get; } = new WinExplorerViewAppearances();
 
         public event WinExplorerViewCustomDrawItemEventHandler CustomDrawItem;
+        public int TopLeftItemIndex { get => GridControl?.FirstShownRow ?? 0; set { if (GridControl != null) GridControl.FirstShownRow = value; } }
+        /// <summary>Thumbnails are asked for again: every shown row raises CustomDrawItem on the next paint.</summary>
+        public void ResetThumbnailCache() => GridControl?.SyncView();
+        public DevExpress.XtraGrid.Views.Grid.ViewInfo.GridHitInfo CalcHitInfo(System.Drawing.Point point) => GridControl?.CalcHitInfo(point) ?? new DevExpress.XtraGrid.Views.Grid.ViewInfo.GridHitInfo();
         public event WinExplorerViewItemClickEventHandler ItemClick;
         public event WinExplorerViewItemDoubleClickEventHandler ItemDoubleClick;
 

@@ -1,5 +1,7 @@
 // Stands in for DevExpress DevExpress.XtraGrid.Views.Grid.ViewInfo: what lies under a point of the grid, and the view's layout info.
+using System.Collections.Generic;
 using System.Drawing;
+using System.Linq;
 using DevExpress.XtraGrid.Columns;
 
 namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
@@ -32,6 +34,48 @@ namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
         internal GridViewInfo(GridView view) : base(view) { this.view = view; }
         public GridColumnsInfo ColumnsInfo => new GridColumnsInfo(view);
         public GridHitInfo CalcHitInfo(Point pt) => view.CalcHitInfo(pt);
+        public bool IsEditing => view.IsEditing;
+        /// <summary>The shown rows and their bounds in the grid control.</summary>
+        public List<GridRowInfo> RowsInfo => view.GridControl?.GetRowsInfo() ?? new List<GridRowInfo>();
+        public GridRowInfo GetGridRowInfo(int rowHandle)
+        {
+            int h = rowHandle == GridControl.NewItemRowHandle ? view.GridControl?.NewItemRowIndex ?? -1 : rowHandle;
+            return RowsInfo.FirstOrDefault(r => r.RowHandle == h || rowHandle == GridControl.NewItemRowHandle && r.RowIndex == h);
+        }
+        public GridCellInfo GetGridCellInfo(int rowHandle, GridColumn column)
+        {
+            var row = GetGridRowInfo(rowHandle);
+            if (row == null || column == null) return null;
+            var colBounds = view.GridControl.GetColumnBounds(column);
+            if (colBounds.IsEmpty) return null;
+            return new GridCellInfo(row.RowHandle, column, new Rectangle(colBounds.Left, row.Bounds.Top, colBounds.Width, row.Bounds.Height));
+        }
+        public GridViewRects ViewRects => new GridViewRects(view.GridControl?.GetRowsArea() ?? Rectangle.Empty, Bounds);
+        public int ColumnRowHeight => view.GridControl?.ColumnHeaderHeight ?? 0;
+    }
+
+    public class GridRowInfo
+    {
+        internal GridRowInfo(int rowHandle, int rowIndex, Rectangle bounds, Rectangle indicatorRect) { RowHandle = rowHandle; RowIndex = rowIndex; Bounds = bounds; IndicatorRect = indicatorRect; }
+        public int RowHandle { get; }
+        internal int RowIndex { get; }
+        public Rectangle Bounds { get; }
+        public Rectangle IndicatorRect { get; }
+    }
+
+    public class GridCellInfo
+    {
+        internal GridCellInfo(int rowHandle, GridColumn column, Rectangle bounds) { RowHandle = rowHandle; Column = column; Bounds = bounds; }
+        public int RowHandle { get; }
+        public GridColumn Column { get; }
+        public Rectangle Bounds { get; }
+    }
+
+    public class GridViewRects
+    {
+        internal GridViewRects(Rectangle rows, Rectangle client) { Rows = rows; Client = client; }
+        public Rectangle Rows { get; }
+        public Rectangle Client { get; }
     }
 
     public class GridColumnsInfo
