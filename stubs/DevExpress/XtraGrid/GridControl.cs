@@ -311,9 +311,9 @@ namespace DevExpress.XtraGrid
                     gv.RaiseRowStyle(new RowStyleEventArgs(e.RowIndex, a));
                     gv.RaiseRowCellStyle(new RowCellStyleEventArgs(e.RowIndex, c, a, gv.GetRowCellValue(e.RowIndex, c)));
                 }
-                if (a.Options.UseBackColor && !a.BackColor.IsEmpty) e.CellStyle.BackColor = a.BackColor;
-                if (a.Options.UseForeColor && !a.ForeColor.IsEmpty) e.CellStyle.ForeColor = a.ForeColor;
-                Font f = a.Options.UseFont && a.Font != null ? a.Font : null;
+                if (!a.BackColor.IsEmpty) e.CellStyle.BackColor = a.BackColor;
+                if (!a.ForeColor.IsEmpty) e.CellStyle.ForeColor = a.ForeColor;
+                Font f = FontOf(a);
                 if (a.FontStyleDelta != FontStyle.Regular) f = new Font(f ?? grid.Font, (f ?? grid.Font).Style | a.FontStyleDelta);
                 if (f != null) e.CellStyle.Font = f;
                 if (a.TextOptions.HAlignment != HorzAlignment.Default)
@@ -427,11 +427,14 @@ namespace DevExpress.XtraGrid
             if (e.Allow && e.Menu != null && e.Menu.Items.Count > 0) e.Menu.ToContextMenu().Show(grid, location);
         }
 
+        /// <summary>The appearance's own font, or null when it keeps the default one.</summary>
+        internal static Font FontOf(AppearanceObject a) => a.Font != null && (a.Options.UseFont || !a.Font.Equals(DefaultFont)) ? a.Font : null;
+
         static void Merge(AppearanceObject target, AppearanceObject source)
         {
-            if (source.Options.UseBackColor) target.BackColor = source.BackColor;
-            if (source.Options.UseForeColor) target.ForeColor = source.ForeColor;
-            if (source.Options.UseFont) target.Font = source.Font;
+            if (!source.BackColor.IsEmpty) target.BackColor = source.BackColor;
+            if (!source.ForeColor.IsEmpty) target.ForeColor = source.ForeColor;
+            if (FontOf(source) != null) target.Font = source.Font;
             if (source.FontStyleDelta != FontStyle.Regular) target.FontStyleDelta = source.FontStyleDelta;
             if (source.TextOptions.HAlignment != HorzAlignment.Default) target.TextOptions.HAlignment = source.TextOptions.HAlignment;
         }

@@ -8,7 +8,8 @@ namespace DevExpress.Utils
     public enum HorzAlignment { Default, Near, Center, Far }
     public enum VertAlignment { Default, Top, Center, Bottom }
     public enum WordWrap { Default, Wrap, NoWrap }
-    public enum DefaultBoolean { True, False, Default }
+    public enum DefaultBoolean { True = 0, False = 1, Default = 2 }
+    public enum EditorShowMode { Default, MouseDown, MouseUp, Click, MouseDownFocused }
 
     public class FormatInfo
     {

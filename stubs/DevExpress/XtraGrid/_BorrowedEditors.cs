@@ -1,8 +1,7 @@
 // Stands in for DevExpress DevExpress.XtraEditors.Controls (borrowed until the editors stand-in provides these; delete on merge).
 namespace DevExpress.XtraEditors.Controls
 {
-    public enum ExceptionMode { DisplayError, ThrowException, NoAction, Ignore }
-    public enum EditorShowMode { Default, MouseDown, MouseUp, Click, MouseDownFocused }
+    public enum ExceptionMode { Default, DisplayError, ThrowException, NoAction, Ignore }
 }
 
 namespace DevExpress.XtraEditors.Controls
@@ -19,11 +18,12 @@ namespace DevExpress.XtraEditors.Controls
 
     public class InvalidValueExceptionEventArgs : EventArgs
     {
-        public InvalidValueExceptionEventArgs(string errorText, object value) { ErrorText = errorText; Value = value; }
+        public InvalidValueExceptionEventArgs(string errorText, Exception exception, object value) { ErrorText = errorText; Exception = exception; Value = value; }
         public string ErrorText { get; set; }
+        public Exception Exception { get; }
         public object Value { get; }
-        public string WindowCaption { get; set; } = "Error";
-        public ExceptionMode ExceptionMode { get; set; } = ExceptionMode.DisplayError;
+        public string WindowCaption { get; set; }
+        public ExceptionMode ExceptionMode { get; set; }
     }
     public delegate void InvalidValueExceptionEventHandler(object sender, InvalidValueExceptionEventArgs e);
 }

@@ -413,9 +413,9 @@ namespace DevExpress.XtraTreeList
                 var a = new AppearanceObject();
                 if (first != null) a.Assign(first.AppearanceCell);
                 NodeCellStyle(this, new GetCustomNodeCellStyleEventArgs(n, first, a));
-                if (a.Options.UseBackColor) tn.BackColor = a.BackColor;
-                if (a.Options.UseForeColor) tn.ForeColor = a.ForeColor;
-                if (a.Options.UseFont && a.Font != null) tn.NodeFont = a.Font;
+                if (!a.BackColor.IsEmpty) tn.BackColor = a.BackColor;
+                if (!a.ForeColor.IsEmpty) tn.ForeColor = a.ForeColor;
+                if (DevExpress.XtraGrid.GridControl.FontOf(a) != null) tn.NodeFont = a.Font;
             }
             n.shown = tn;
             target.Add(tn);

@@ -9,6 +9,7 @@ using DevExpress.XtraTreeList.Nodes;
 namespace DevExpress.XtraTreeList
 {
     public enum ScrollVisibility { Auto, Always, Never }
+    public enum TreeListEditorShowMode { Default, MouseDown, MouseUp, Click, MouseDownFocused, DoubleClick }
     public enum DrawFocusRectStyle { None, CellFocus, RowFocus, RowFullFocus }
     public enum FindMode { Default, Always, FindClick }
     public enum FilterMode { Default, Standard, Smart, Extended, ParentBranch, EntireBranch, Matches }
@@ -43,7 +44,7 @@ namespace DevExpress.XtraTreeList
         public bool ExpandNodesOnFiltering { get; set; }
         public bool AllowIndeterminateCheckState { get; set; }
         public bool PopulateServiceColumns { get; set; }
-        public DevExpress.XtraEditors.Controls.EditorShowMode EditorShowMode { get; set; }
+        public TreeListEditorShowMode EditorShowMode { get; set; }
     }
 
     public class TreeListOptionsSelection

@@ -684,7 +684,7 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool AutoUpdateTotalSummary { get; set; } = true;
         public bool CopyToClipboardWithColumnHeaders { get; set; } = true;
         public bool KeepGroupExpandedOnSorting { get; set; }
-        public DevExpress.XtraEditors.Controls.EditorShowMode EditorShowMode { get; set; }
+        public DevExpress.Utils.EditorShowMode EditorShowMode { get; set; }
         public DevExpress.XtraGrid.Views.Grid.GridEditingMode EditingMode { get; set; }
         public DevExpress.Utils.DefaultBoolean AllowAddRowsDefault { get; set; }
         public DevExpress.Utils.DefaultBoolean AllowSortAnimation { get; set; }

@@ -111,7 +111,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         {
             ValidatingEditor?.Invoke(this, e);
             if (e.Valid) return true;
-            var x = new DevExpress.XtraEditors.Controls.InvalidValueExceptionEventArgs(e.ErrorText, e.Value);
+            var x = new DevExpress.XtraEditors.Controls.InvalidValueExceptionEventArgs(e.ErrorText, null, e.Value) { ExceptionMode = DevExpress.XtraEditors.Controls.ExceptionMode.DisplayError, WindowCaption = "Error" };
             InvalidValueException?.Invoke(this, x);
             if (x.ExceptionMode == DevExpress.XtraEditors.Controls.ExceptionMode.DisplayError) MessageBox.Show(x.ErrorText, x.WindowCaption);
             return false;
