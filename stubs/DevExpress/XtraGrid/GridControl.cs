@@ -212,6 +212,9 @@ namespace DevExpress.XtraGrid
             return i < 0 ? Rectangle.Empty : grid.GetColumnDisplayRectangle(i, false);
         }
 
+        internal Control EditingControl => grid.EditingControl;
+        public event KeyEventHandler EditorKeyDown;
+
         internal int FirstShownRow
         {
             get => Math.Max(0, grid.FirstDisplayedScrollingRowIndex);
@@ -335,7 +338,12 @@ namespace DevExpress.XtraGrid
                 finally { syncing--; }
             };
             grid.CellBeginEdit += (s, e) => { var cv = View; if (cv != null && !cv.RaiseShowingEditor()) e.Cancel = true; };
-            grid.EditingControlShowing += (s, e) => View?.RaiseShownEditor();
+            grid.EditingControlShowing += (s, e) =>
+            {
+                e.Control.KeyDown -= OnEditorKeyDown;
+                e.Control.KeyDown += OnEditorKeyDown;
+                View?.RaiseShownEditor();
+            };
             grid.CellEndEdit += (s, e) => View?.RaiseHiddenEditor();
             grid.CellValidating += (s, e) =>
             {
@@ -404,6 +412,8 @@ namespace DevExpress.XtraGrid
             grid.GotFocus += (s, e) => mainView?.RaiseGotFocus();
             grid.LostFocus += (s, e) => mainView?.RaiseLostFocus();
         }
+
+        void OnEditorKeyDown(object sender, KeyEventArgs e) => EditorKeyDown?.Invoke(this, e);
 
         void OnGridKeyDown(object sender, KeyEventArgs e)
         {

@@ -1,6 +1,7 @@
 // Stands in for DevExpress DevExpress.XtraTreeList: tree list options, appearances, events and hit info.
 using System;
 using System.ComponentModel;
+using System.Linq;
 using System.Drawing;
 using DevExpress.Utils;
 using DevExpress.XtraTreeList.Columns;
@@ -268,6 +269,14 @@ namespace DevExpress.XtraTreeList.ViewInfo
         internal TreeListViewInfo(TreeList treeList) { this.treeList = treeList; }
         public Rectangle Bounds => treeList.ClientRectangle;
         public ColumnInfo GetColumnInfo(DevExpress.XtraTreeList.Columns.TreeListColumn column) => column == null ? null : new ColumnInfo(column, treeList.ClientRectangle);
+        public ColumnsInfo ColumnsInfo => new ColumnsInfo(this);
+    }
+
+    public class ColumnsInfo
+    {
+        readonly TreeListViewInfo info;
+        internal ColumnsInfo(TreeListViewInfo info) { this.info = info; }
+        public ColumnInfo this[DevExpress.XtraTreeList.Columns.TreeListColumn column] => info.GetColumnInfo(column);
     }
 
     public class ColumnInfo

@@ -36,6 +36,9 @@ namespace DevExpress.XtraGrid.Views.Base
         public ColumnViewOptionsBehavior OptionsBehavior { get; } = new ColumnViewOptionsBehavior();
         public ColumnViewOptionsSelection OptionsSelection { get; } = new ColumnViewOptionsSelection();
         public ColumnViewOptionsFind OptionsFind { get; } = new ColumnViewOptionsFind();
+        public DevExpress.XtraGrid.Views.Grid.GridOptionsLayout OptionsLayout { get; } = new DevExpress.XtraGrid.Views.Grid.GridOptionsLayout();
+        /// <summary>The in-place editor while a cell is edited (the grid control's editing control), else null.</summary>
+        public object ActiveEditor => editing ? GridControl?.EditingControl : null;
 
         public event FocusedRowChangedEventHandler FocusedRowChanged;
         public event FocusedColumnChangedEventHandler FocusedColumnChanged;

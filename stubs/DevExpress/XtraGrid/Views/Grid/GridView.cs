@@ -26,7 +26,6 @@ namespace DevExpress.XtraGrid.Views.Grid
         public GridOptionsPrint OptionsPrint { get; } = new GridOptionsPrint();
         public GridOptionsMenu OptionsMenu { get; } = new GridOptionsMenu();
         public GridOptionsDetail OptionsDetail { get; } = new GridOptionsDetail();
-        public GridOptionsLayout OptionsLayout { get; } = new GridOptionsLayout();
         public GridOptionsNavigation OptionsNavigation { get; } = new GridOptionsNavigation();
         public GridOptionsClipboard OptionsClipboard { get; } = new GridOptionsClipboard();
         public GridOptionsEditForm OptionsEditForm { get; } = new GridOptionsEditForm();

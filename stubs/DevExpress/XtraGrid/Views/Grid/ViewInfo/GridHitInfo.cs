@@ -82,9 +82,12 @@ namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
     {
         readonly GridView view;
         internal GridColumnsInfo(GridView view) { this.view = view; }
-        public GridColumnInfoArgs this[GridColumn column] => column == null ? null : new GridColumnInfoArgs(column, view.GridControl?.GetColumnBounds(column) ?? Rectangle.Empty);
+        public DevExpress.XtraGrid.Drawing.GridColumnInfoArgs this[GridColumn column] => column == null ? null : new DevExpress.XtraGrid.Drawing.GridColumnInfoArgs(column, view.GridControl?.GetColumnBounds(column) ?? Rectangle.Empty);
     }
+}
 
+namespace DevExpress.XtraGrid.Drawing
+{
     public class GridColumnInfoArgs
     {
         internal GridColumnInfoArgs(GridColumn column, Rectangle bounds) { Column = column; Bounds = bounds; }
