@@ -26,7 +26,8 @@ namespace DevExpress.XtraGrid
         readonly TextBox findBox;
         BaseView mainView;
         object dataSource;
-        int updateLock, syncing, addingRow;
+        int updateLock, syncing;
+        bool hasNewItemRow;
 
         public GridControl()
         {
@@ -35,7 +36,7 @@ namespace DevExpress.XtraGrid
                 Dock = DockStyle.Fill, VirtualMode = true, AllowUserToAddRows = false, AllowUserToDeleteRows = false,
                 AllowUserToOrderColumns = true, SelectionMode = DataGridViewSelectionMode.FullRowSelect, MultiSelect = false,
                 AutoGenerateColumns = false, BackgroundColor = SystemColors.Window, BorderStyle = BorderStyle.None,
-                EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2,
+                EditMode = DataGridViewEditMode.EditProgrammatically, ReadOnly = true,
             };
             footer = new Label { Dock = DockStyle.Bottom, Height = 22, Visible = false, TextAlign = ContentAlignment.MiddleLeft };
             findBox = new TextBox { Dock = DockStyle.Top, Visible = false };
@@ -67,6 +68,9 @@ namespace DevExpress.XtraGrid
         public ViewRepositoryCollection ViewCollection { get; }
         public GridLevelTree LevelTree { get; }
         public ControlNavigator EmbeddedNavigator { get; } = new ControlNavigator();
+        public DevExpress.XtraEditors.Repository.RepositoryItemCollection RepositoryItems { get; } = new DevExpress.XtraEditors.Repository.RepositoryItemCollection();
+        public DevExpress.Utils.ToolTipController ToolTipController { get; set; }
+        public DevExpress.LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new DevExpress.LookAndFeel.UserLookAndFeel();
         public bool UseEmbeddedNavigator { get; set; }
         public bool IsPrinting => false;
         public bool ShowOnlyPredefinedDetails { get; set; }
@@ -119,7 +123,7 @@ namespace DevExpress.XtraGrid
                     grid.Columns.Clear();
                     foreach (var c in cols)
                     {
-                        DataGridViewColumn dc = c.ColumnType == typeof(bool) ? (DataGridViewColumn)new DataGridViewCheckBoxColumn() : new DataGridViewTextBoxColumn();
+                        DataGridViewColumn dc = c.ColumnType == typeof(bool) || c.ColumnEdit is DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit ? (DataGridViewColumn)new DataGridViewCheckBoxColumn() : new DataGridViewTextBoxColumn();
                         dc.Tag = c;
                         dc.SortMode = DataGridViewColumnSortMode.Programmatic;
                         grid.Columns.Add(dc);
@@ -152,10 +156,12 @@ namespace DevExpress.XtraGrid
                 }
                 findBox.Visible = cv.OptionsFind.AlwaysVisible || (gv?.IsFindPanelVisible ?? false);
                 bool allowAdd = gv != null && gv.OptionsView.NewItemRowPosition != NewItemRowPosition.None && editable && cv.OptionsBehavior.AllowAddRows;
+                hasNewItemRow = allowAdd;
                 int count = cv.RowCount + (allowAdd ? 1 : 0);
-                if (addingRow == 0 && (grid.RowCount != count || grid.AllowUserToAddRows != allowAdd))
+                if (grid.RowCount != count)
                 {
-                    try { if (grid.AllowUserToAddRows != allowAdd) grid.AllowUserToAddRows = allowAdd; grid.RowCount = count; }
+                    if (inplace != null && editRow >= count) CloseInplaceEditor(false);
+                    try { grid.RowCount = count; }
                     catch (InvalidOperationException) { grid.CurrentCell = null; grid.RowCount = count; }
                 }
                 grid.Invalidate();
@@ -169,6 +175,7 @@ namespace DevExpress.XtraGrid
             var cv = View;
             if (cv == null || syncing > 0 || grid.Columns.Count == 0) return;
             int row = cv.FocusedRowHandle;
+            if (row == NewItemRowHandle) row = NewItemRowIndex;
             syncing++;
             try
             {
@@ -199,8 +206,6 @@ namespace DevExpress.XtraGrid
             if (rowHandle >= 0 && rowHandle < grid.RowCount && grid.Rows[rowHandle].Displayed == false)
                 try { grid.FirstDisplayedScrollingRowIndex = rowHandle; } catch (InvalidOperationException) { }
         }
-        internal void BeginCellEdit() { if (grid.CurrentCell != null) grid.BeginEdit(true); }
-        internal void EndCellEdit() { if (grid.IsCurrentCellInEditMode) grid.EndEdit(); }
         internal int MeasureColumn(GridColumn c)
         {
             int i = shownColumns.IndexOf(c);
@@ -212,7 +217,6 @@ namespace DevExpress.XtraGrid
             return i < 0 ? Rectangle.Empty : grid.GetColumnDisplayRectangle(i, false);
         }
 
-        internal Control EditingControl => grid.EditingControl;
         public event KeyEventHandler EditorKeyDown;
 
         internal int FirstShownRow
@@ -220,7 +224,7 @@ namespace DevExpress.XtraGrid
             get => Math.Max(0, grid.FirstDisplayedScrollingRowIndex);
             set { if (value >= 0 && value < grid.RowCount) try { grid.FirstDisplayedScrollingRowIndex = value; } catch (InvalidOperationException) { } }
         }
-        internal int NewItemRowIndex => grid.AllowUserToAddRows ? grid.RowCount - 1 : -1;
+        internal int NewItemRowIndex => hasNewItemRow ? View?.RowCount ?? -1 : -1;
         internal int ColumnHeaderHeight => grid.ColumnHeadersVisible ? grid.ColumnHeadersHeight : 0;
         internal Rectangle GetRowsArea()
         {
@@ -266,20 +270,11 @@ namespace DevExpress.XtraGrid
             grid.CellValueNeeded += (s, e) =>
             {
                 var cv = View; var c = ColumnAt(e.ColumnIndex);
-                if (cv == null || c == null || e.RowIndex >= cv.RowCount) return;
+                if (cv == null || c == null) return;
+                if (e.RowIndex >= cv.RowCount) { if (e.ColumnIndex == 0 && cv is GridView g0) e.Value = g0.NewItemRowText; return; }
                 e.Value = grid.Columns[e.ColumnIndex] is DataGridViewCheckBoxColumn ? cv.GetRowCellValue(e.RowIndex, c) is true : (object)cv.GetRowCellDisplayText(e.RowIndex, c);
             };
-            grid.CellValuePushed += (s, e) =>
-            {
-                var cv = View; var c = ColumnAt(e.ColumnIndex);
-                if (cv == null || c == null) return;
-                cv.SetRowCellValue(e.RowIndex, c, ConvertTo(e.Value, c.ColumnType));
-            };
-            grid.NewRowNeeded += (s, e) =>
-            {
-                addingRow++;
-                try { View?.AddNewRow(); } finally { addingRow--; }
-            };
+
             grid.RowValidating += (s, e) =>
             {
                 var cv = View;
@@ -317,7 +312,6 @@ namespace DevExpress.XtraGrid
                 if (!a.BackColor.IsEmpty) e.CellStyle.BackColor = a.BackColor;
                 if (!a.ForeColor.IsEmpty) e.CellStyle.ForeColor = a.ForeColor;
                 Font f = FontOf(a);
-                if (a.FontStyleDelta != FontStyle.Regular) f = new Font(f ?? grid.Font, (f ?? grid.Font).Style | a.FontStyleDelta);
                 if (f != null) e.CellStyle.Font = f;
                 if (a.TextOptions.HAlignment != HorzAlignment.Default)
                     e.CellStyle.Alignment = a.TextOptions.HAlignment == HorzAlignment.Near ? DataGridViewContentAlignment.MiddleLeft : a.TextOptions.HAlignment == HorzAlignment.Center ? DataGridViewContentAlignment.MiddleCenter : DataGridViewContentAlignment.MiddleRight;
@@ -326,7 +320,12 @@ namespace DevExpress.XtraGrid
             {
                 if (syncing > 0 || grid.CurrentCell == null) return;
                 syncing++;
-                try { View?.OnGridFocus(grid.CurrentCell.RowIndex, ColumnAt(grid.CurrentCell.ColumnIndex)); }
+                try
+                {
+                    if (inplace != null && (grid.CurrentCell.RowIndex != editRow || ColumnAt(grid.CurrentCell.ColumnIndex) != editCol)) CloseInplaceEditor(true);
+                    int r = grid.CurrentCell.RowIndex;
+                    View?.OnGridFocus(hasNewItemRow && r == View.RowCount ? NewItemRowHandle : r, ColumnAt(grid.CurrentCell.ColumnIndex));
+                }
                 finally { syncing--; }
             };
             grid.SelectionChanged += (s, e) =>
@@ -337,19 +336,20 @@ namespace DevExpress.XtraGrid
                 try { cv.SetSelection(grid.SelectedRows.Cast<DataGridViewRow>().Select(r => r.Index).Concat(grid.SelectedCells.Cast<DataGridViewCell>().Select(x => x.RowIndex)).Distinct()); }
                 finally { syncing--; }
             };
-            grid.CellBeginEdit += (s, e) => { var cv = View; if (cv != null && !cv.RaiseShowingEditor()) e.Cancel = true; };
-            grid.EditingControlShowing += (s, e) =>
+            grid.CellMouseDown += (s, e) =>
             {
-                e.Control.KeyDown -= OnEditorKeyDown;
-                e.Control.KeyDown += OnEditorKeyDown;
-                View?.RaiseShownEditor();
+                clickOnCurrent = grid.CurrentCell != null && grid.CurrentCell.RowIndex == e.RowIndex && grid.CurrentCell.ColumnIndex == e.ColumnIndex;
+                var mode = View?.OptionsBehavior.EditorShowMode ?? EditorShowMode.Default;
+                if (e.Button == MouseButtons.Left && e.RowIndex >= 0 && (mode == EditorShowMode.MouseDown || mode == EditorShowMode.MouseDownFocused && clickOnCurrent))
+                    BeginInvoke((Action)(() => ShowInplaceEditor(e.RowIndex, ColumnAt(e.ColumnIndex), null)));
             };
-            grid.CellEndEdit += (s, e) => View?.RaiseHiddenEditor();
-            grid.CellValidating += (s, e) =>
+            grid.CellClick += (s, e) =>
             {
-                if (!(mainView is GridView gv) || !grid.IsCurrentCellInEditMode) return;
-                var args = new DevExpress.XtraEditors.Controls.BaseContainerValidateEditorEventArgs(e.FormattedValue);
-                if (!gv.RaiseValidatingEditor(args)) e.Cancel = true;
+                var c = ColumnAt(e.ColumnIndex);
+                if (e.RowIndex < 0 || c == null) return;
+                if (grid.Columns[e.ColumnIndex] is DataGridViewCheckBoxColumn) { ToggleCheck(e.RowIndex, c); return; }
+                var mode = View?.OptionsBehavior.EditorShowMode ?? EditorShowMode.Default;
+                if (clickOnCurrent && (mode == EditorShowMode.Default || mode == EditorShowMode.Click || mode == EditorShowMode.MouseUp)) ShowInplaceEditor(e.RowIndex, c, null);
             };
             grid.DataError += (s, e) => e.ThrowException = false;
             grid.ColumnHeaderMouseClick += (s, e) =>
@@ -408,12 +408,17 @@ namespace DevExpress.XtraGrid
             grid.MouseDoubleClick += (s, e) => OnMouseDoubleClick(e);
             grid.KeyDown += OnGridKeyDown;
             grid.KeyUp += (s, e) => { mainView?.RaiseKeyUp(e); if (!e.Handled) OnKeyUp(e); };
-            grid.KeyPress += (s, e) => { mainView?.RaiseKeyPress(e); if (!e.Handled) OnKeyPress(e); };
+            grid.KeyPress += (s, e) =>
+            {
+                mainView?.RaiseKeyPress(e);
+                if (!e.Handled) OnKeyPress(e);
+                if (!e.Handled && inplace == null && !char.IsControl(e.KeyChar) && grid.CurrentCell != null)
+                    e.Handled = ShowInplaceEditor(grid.CurrentCell.RowIndex, ColumnAt(grid.CurrentCell.ColumnIndex), e.KeyChar);
+            };
+            grid.Scroll += (s, e) => CloseInplaceEditor(true);
             grid.GotFocus += (s, e) => mainView?.RaiseGotFocus();
             grid.LostFocus += (s, e) => mainView?.RaiseLostFocus();
         }
-
-        void OnEditorKeyDown(object sender, KeyEventArgs e) => EditorKeyDown?.Invoke(this, e);
 
         void OnGridKeyDown(object sender, KeyEventArgs e)
         {
@@ -423,6 +428,118 @@ namespace DevExpress.XtraGrid
             if (e.Handled || cv == null) return;
             if (e.KeyCode == Keys.Delete && e.Control && cv.OptionsBehavior.AllowDeleteRows && cv.OptionsBehavior.Editable && !cv.OptionsBehavior.ReadOnly)
             { cv.DeleteRow(cv.FocusedRowHandle); e.Handled = true; }
+            else if (e.KeyCode == Keys.F2 && grid.CurrentCell != null)
+                e.Handled = ShowInplaceEditor(grid.CurrentCell.RowIndex, ColumnAt(grid.CurrentCell.ColumnIndex), null);
+            else if (e.KeyCode == Keys.Escape && cv.FocusedRowModified)
+            { cv.CancelUpdateCurrentRow(); e.Handled = true; }
+        }
+
+        // ---- in-place editors: the column's repository item makes an editor laid over the cell ----
+        DevExpress.XtraEditors.BaseEdit inplace;
+        int editRow = -1;
+        GridColumn editCol;
+        object editOldValue;
+        bool closingEditor, clickOnCurrent;
+
+        internal DevExpress.XtraEditors.BaseEdit InplaceEditor => inplace;
+
+        bool CanEdit(ColumnView cv, GridColumn c) =>
+            cv.OptionsBehavior.Editable && !cv.OptionsBehavior.ReadOnly && c.OptionsColumn.AllowEdit && !c.OptionsColumn.ReadOnly
+            && (c.UnboundType == DevExpress.Data.UnboundColumnType.Bound || string.IsNullOrEmpty(c.UnboundExpression));
+
+        void ToggleCheck(int row, GridColumn c)
+        {
+            var cv = View;
+            if (cv == null || !CanEdit(cv, c) || !cv.RaiseShowingEditor()) return;
+            if (row >= cv.RowCount) cv.AddNewRow();
+            int h = Math.Min(row, cv.RowCount - 1);
+            cv.SetRowCellValue(h, c, !(cv.GetRowCellValue(h, c) is true));
+        }
+
+        internal bool ShowInplaceEditor(int row, GridColumn c, char? firstChar)
+        {
+            var cv = View;
+            if (cv == null || c == null || inplace != null || row < 0 || IsDisposed) return false;
+            if (row == NewItemRowHandle) row = NewItemRowIndex;
+            if (row >= cv.RowCount && !(hasNewItemRow && row == cv.RowCount)) return false;
+            if (!CanEdit(cv, c) || !cv.RaiseShowingEditor()) return false;
+            if (row == cv.RowCount) { cv.AddNewRow(); row = cv.FocusedRowHandle; if (row < 0) return false; }
+            var item = c.ColumnEdit;
+            if (cv is GridView gv) item = gv.RaiseCustomRowCellEditForEditing(row, c, item);
+            var editor = item != null ? item.CreateEditor() : new DevExpress.XtraEditors.TextEdit();
+            int colIndex = shownColumns.IndexOf(c);
+            if (colIndex < 0) return false;
+            MakeRowVisible(row);
+            var rect = grid.GetCellDisplayRectangle(colIndex, row, false);
+            if (rect.IsEmpty) return false;
+            editOldValue = cv.GetRowCellValue(row, c);
+            editor.Bounds = rect;
+            editor.EditValue = editOldValue is DBNull ? null : editOldValue;
+            inplace = editor; editRow = row; editCol = c;
+            grid.Controls.Add(editor);
+            editor.KeyDown += OnInplaceKeyDown;
+            editor.Leave += (s, e) => CloseInplaceEditor(true);
+            editor.Focus();
+            if (firstChar.HasValue && editor.Controls.Count > 0 && editor.Controls[0] is TextBoxBase tb) { tb.Text = firstChar.Value.ToString(); tb.SelectionStart = tb.Text.Length; }
+            else if (firstChar.HasValue) editor.Text = firstChar.Value.ToString();
+            cv.editing = true;
+            cv.RaiseShownEditor();
+            return true;
+        }
+
+        /// <summary>Writes the editor's value into the cell (after the view's validation); false when validation refuses it.</summary>
+        internal bool PostInplaceEditor()
+        {
+            var cv = View;
+            if (inplace == null || cv == null) return true;
+            object v = inplace.EditValue;
+            if (mainView is GridView gv)
+            {
+                var args = new DevExpress.XtraEditors.Controls.BaseContainerValidateEditorEventArgs(v);
+                if (!gv.RaiseValidatingEditor(args)) return false;
+                v = args.Value;
+            }
+            if (!Equals(v ?? DBNull.Value, editOldValue ?? DBNull.Value)) cv.SetRowCellValue(editRow, editCol, ConvertTo(v, editCol.ColumnType));
+            editOldValue = v;
+            return true;
+        }
+
+        internal bool CloseInplaceEditor(bool post)
+        {
+            if (inplace == null || closingEditor) return true;
+            closingEditor = true;
+            try
+            {
+                if (post && !PostInplaceEditor()) return false;
+                var ed = inplace;
+                inplace = null; editRow = -1; editCol = null;
+                grid.Controls.Remove(ed);
+                ed.Dispose();
+                var cv = View;
+                if (cv != null) cv.RaiseHiddenEditor();
+                if (!IsDisposed) grid.Focus();
+                return true;
+            }
+            finally { closingEditor = false; }
+        }
+
+        void OnInplaceKeyDown(object sender, KeyEventArgs e)
+        {
+            EditorKeyDown?.Invoke(this, e);
+            if (e.Handled) return;
+            if (e.KeyCode == Keys.Escape) { CloseInplaceEditor(false); e.Handled = true; }
+            else if (e.KeyCode == Keys.Enter || e.KeyCode == Keys.Tab)
+            {
+                int row = editRow, col = shownColumns.IndexOf(editCol);
+                if (!CloseInplaceEditor(true)) return;
+                e.Handled = true; e.SuppressKeyPress = true;
+                bool next = e.KeyCode == Keys.Tab || (mainView as GridView)?.OptionsNavigation.EnterMoveNextColumn == true;
+                if (next && row >= 0 && row < grid.RowCount)
+                {
+                    if (col + 1 < grid.Columns.Count) grid.CurrentCell = grid.Rows[row].Cells[col + 1];
+                    else if (row + 1 < grid.RowCount) grid.CurrentCell = grid.Rows[row + 1].Cells[0];
+                }
+            }
         }
 
         void ShowViewMenu(Point location)
@@ -434,7 +551,7 @@ namespace DevExpress.XtraGrid
             var menu = new DevExpress.XtraGrid.Menu.GridViewMenu(gv) { MenuType = type };
             var e = new PopupMenuShowingEventArgs(type, menu, hit, location);
             gv.RaisePopupMenuShowing(e);
-            if (e.Allow && e.Menu != null && e.Menu.Items.Count > 0) e.Menu.ToContextMenu().Show(grid, location);
+            if (e.Allow && e.Menu != null && e.Menu.Items.Count > 0) e.Menu.ShowPopup(grid, location);
         }
 
         /// <summary>The appearance's own font, or null when it keeps the default one.</summary>
@@ -445,7 +562,6 @@ namespace DevExpress.XtraGrid
             if (!source.BackColor.IsEmpty) target.BackColor = source.BackColor;
             if (!source.ForeColor.IsEmpty) target.ForeColor = source.ForeColor;
             if (FontOf(source) != null) target.Font = source.Font;
-            if (source.FontStyleDelta != FontStyle.Regular) target.FontStyleDelta = source.FontStyleDelta;
             if (source.TextOptions.HAlignment != HorzAlignment.Default) target.TextOptions.HAlignment = source.TextOptions.HAlignment;
         }
 

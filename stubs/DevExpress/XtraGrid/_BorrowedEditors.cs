@@ -1,41 +1,12 @@
-// Stands in for DevExpress DevExpress.XtraEditors.Controls (borrowed until the editors stand-in provides these; delete on merge).
-namespace DevExpress.XtraEditors.Controls
-{
-    public enum ExceptionMode { Default, DisplayError, ThrowException, NoAction, Ignore }
-}
-
-namespace DevExpress.XtraEditors.Controls
-{
-    using System;
-    public class BaseContainerValidateEditorEventArgs : EventArgs
-    {
-        public BaseContainerValidateEditorEventArgs(object value) { Value = value; }
-        public object Value { get; set; }
-        public bool Valid { get; set; } = true;
-        public string ErrorText { get; set; } = "";
-    }
-    public delegate void BaseContainerValidateEditorEventHandler(object sender, BaseContainerValidateEditorEventArgs e);
-
-    public class InvalidValueExceptionEventArgs : EventArgs
-    {
-        public InvalidValueExceptionEventArgs(string errorText, Exception exception, object value) { ErrorText = errorText; Exception = exception; Value = value; }
-        public string ErrorText { get; set; }
-        public Exception Exception { get; }
-        public object Value { get; }
-        public string WindowCaption { get; set; }
-        public ExceptionMode ExceptionMode { get; set; }
-    }
-    public delegate void InvalidValueExceptionEventHandler(object sender, InvalidValueExceptionEventArgs e);
-}
-
+// Stands in for DevExpress DevExpress.XtraEditors (borrowed by the grid stand-in until the editors stand-in provides these; delete on merge).
 namespace DevExpress.XtraEditors.Controls
 {
     public enum CheckBoxStyle { Default, Standard, Radio, Custom, SvgCheckBox1, SvgToggle1 }
 }
 
-namespace DevExpress.XtraEditors.Controls
+namespace DevExpress.XtraEditors.DXErrorProvider
 {
-    public enum BorderStyles { Default, NoBorder, Simple, Flat, HotFlat, UltraFlat, Style3D, Office2003 }
+    public enum ErrorType { None, Default, Information, Warning, Critical, User1, User2, User3, User4, User5, User6, User7, User8, User9 }
 }
 
 namespace DevExpress.XtraEditors
@@ -44,19 +15,16 @@ namespace DevExpress.XtraEditors
     public enum TileControlScrollMode { Default, ScrollBar, ScrollButtons, None, Touch }
 }
 
-namespace DevExpress.Utils.Html
+namespace DevExpress.XtraEditors.Repository
 {
-    public class HtmlTemplate
+    /// <summary>The repository items a grid or tree list owns.</summary>
+    public class RepositoryItemCollection : System.Collections.CollectionBase
     {
-        public HtmlTemplate() { }
-        public HtmlTemplate(string template, string styles) { Template = template; Styles = styles; }
-        public string Name { get; set; } = "";
-        public string Template { get; set; } = "";
-        public string Styles { get; set; } = "";
+        public RepositoryItem this[int index] => (RepositoryItem)InnerList[index];
+        public int Add(RepositoryItem item) => InnerList.Contains(item) ? InnerList.IndexOf(item) : InnerList.Add(item);
+        public void AddRange(RepositoryItem[] items) { foreach (var i in items) Add(i); }
+        public bool Contains(RepositoryItem item) => InnerList.Contains(item);
+        public void Remove(RepositoryItem item) => InnerList.Remove(item);
+        public int IndexOf(RepositoryItem item) => InnerList.IndexOf(item);
     }
-}
-
-namespace DevExpress.XtraEditors.DXErrorProvider
-{
-    public enum ErrorType { None, Default, Information, Warning, Critical, User1, User2, User3, User4, User5, User6, User7, User8, User9 }
 }

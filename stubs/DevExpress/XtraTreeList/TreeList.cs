@@ -42,6 +42,7 @@ namespace DevExpress.XtraTreeList
         }
 
         public TreeListNodes Nodes { get; }
+        public DevExpress.XtraEditors.Repository.RepositoryItemCollection RepositoryItems { get; } = new DevExpress.XtraEditors.Repository.RepositoryItemCollection();
         public TreeListColumnCollection Columns { get; }
         public TreeListMultiSelection Selection { get; }
         public TreeListOptionsView OptionsView { get; } = new TreeListOptionsView();
@@ -231,7 +232,7 @@ namespace DevExpress.XtraTreeList
         {
             if (column == null) return "";
             object v = GetNodeValue(node, column);
-            string text = column.Format.GetDisplayText(v);
+            string text = column.ColumnEdit != null ? column.ColumnEdit.GetDisplayText(column.Format.IsEmpty ? null : column.Format, v) : column.Format.GetDisplayText(v);
             if (CustomColumnDisplayText != null)
             {
                 var e = new CustomColumnDisplayTextEventArgs(node, column, v, text);
@@ -446,7 +447,7 @@ namespace DevExpress.XtraTreeList
                 var menu = new DevExpress.XtraTreeList.Menu.TreeListMenu(this) { MenuType = hit.Node != null ? DevExpress.XtraTreeList.Menu.TreeListMenuType.Node : DevExpress.XtraTreeList.Menu.TreeListMenuType.User };
                 var args = new PopupMenuShowingEventArgs(menu, hit, e.Location);
                 PopupMenuShowing?.Invoke(this, args);
-                if (args.Allow && args.Menu != null && args.Menu.Items.Count > 0) args.Menu.ToContextMenu().Show(view, e.Location);
+                if (args.Allow && args.Menu != null && args.Menu.Items.Count > 0) args.Menu.ShowPopup(view, e.Location);
             };
             view.MouseUp += (s, e) => OnMouseUp(e);
             view.MouseMove += (s, e) => OnMouseMove(e);

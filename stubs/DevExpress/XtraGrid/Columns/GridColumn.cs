@@ -95,7 +95,12 @@ namespace DevExpress.XtraGrid.Columns
         /// <summary>The column's first total summary (made on first use).</summary>
         public GridColumnSummaryItem SummaryItem { get { if (Summary.Count == 0) Summary.Add(new GridColumnSummaryItem()); return Summary[0]; } }
 
-        internal string FormatDisplayText(object value) => DisplayFormat.GetDisplayText(value);
+        public DevExpress.XtraEditors.Repository.RepositoryItem ColumnEdit { get; set; }
+        public string ColumnEditName => ColumnEdit?.Name ?? "";
+
+        /// <summary>The value's text: through the column's editor when it has one (the column's format, when set, first).</summary>
+        internal string FormatDisplayText(object value) =>
+            ColumnEdit != null ? ColumnEdit.GetDisplayText(DisplayFormat.IsEmpty ? null : DisplayFormat, value) : DisplayFormat.GetDisplayText(value);
         public int GetBestWidth() => Math.Max(MinWidth, System.Windows.Forms.TextRenderer.MeasureText(GetCaption(), System.Drawing.SystemFonts.DefaultFont).Width + 16);
         public void BestFit() => Width = GetBestWidth();
 

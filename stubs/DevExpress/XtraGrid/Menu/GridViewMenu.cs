@@ -10,6 +10,6 @@ namespace DevExpress.XtraGrid.Menu
         public GridView View { get; }
         public GridMenuType MenuType { get; internal set; }
         public void Init(object info) { }
-        public void Show(System.Drawing.Point point) { if (View?.GridControl != null && Items.Count > 0) ToContextMenu().Show(View.GridControl, point); }
+        public void Show(System.Drawing.Point point) { if (View?.GridControl != null && Items.Count > 0) ShowPopup(View.GridControl, point); }
     }
 }

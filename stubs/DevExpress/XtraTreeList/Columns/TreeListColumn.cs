@@ -25,6 +25,7 @@ namespace DevExpress.XtraTreeList.Columns
         public int MinWidth { get; set; } = 20;
         public int AbsoluteIndex => treeList == null ? -1 : treeList.Columns.IndexOf(this);
         public FormatInfo Format { get; } = new FormatInfo();
+        public DevExpress.XtraEditors.Repository.RepositoryItem ColumnEdit { get; set; }
         public AppearanceObject AppearanceCell { get; } = new AppearanceObject();
         public AppearanceObject AppearanceHeader { get; } = new AppearanceObject();
         public TreeListOptionsColumn OptionsColumn { get; } = new TreeListOptionsColumn();

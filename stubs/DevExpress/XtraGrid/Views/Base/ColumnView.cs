@@ -38,7 +38,7 @@ namespace DevExpress.XtraGrid.Views.Base
         public ColumnViewOptionsFind OptionsFind { get; } = new ColumnViewOptionsFind();
         public DevExpress.XtraGrid.Views.Grid.GridOptionsLayout OptionsLayout { get; } = new DevExpress.XtraGrid.Views.Grid.GridOptionsLayout();
         /// <summary>The in-place editor while a cell is edited (the grid control's editing control), else null.</summary>
-        public object ActiveEditor => editing ? GridControl?.EditingControl : null;
+        public DevExpress.XtraEditors.BaseEdit ActiveEditor => GridControl?.InplaceEditor;
 
         public event FocusedRowChangedEventHandler FocusedRowChanged;
         public event FocusedColumnChangedEventHandler FocusedColumnChanged;
@@ -556,10 +556,10 @@ namespace DevExpress.XtraGrid.Views.Base
         // ---- editor state (cells are edited in the grid control) ----
         internal bool editing;
         public override bool IsEditing => editing;
-        public void ShowEditor() => GridControl?.BeginCellEdit();
-        public void HideEditor() => GridControl?.EndCellEdit();
-        public void CloseEditor() => GridControl?.EndCellEdit();
-        public bool PostEditor() { GridControl?.EndCellEdit(); return true; }
+        public void ShowEditor() => GridControl?.ShowInplaceEditor(FocusedRowHandle, FocusedColumn, null);
+        public void HideEditor() => GridControl?.CloseInplaceEditor(false);
+        public void CloseEditor() => GridControl?.CloseInplaceEditor(true);
+        public bool PostEditor() => GridControl?.PostInplaceEditor() ?? true;
         internal bool RaiseShowingEditor() { var e = new CancelEventArgs(); ShowingEditor?.Invoke(this, e); return !e.Cancel; }
         internal void RaiseShownEditor() { editing = true; ShownEditor?.Invoke(this, EventArgs.Empty); }
         internal void RaiseHiddenEditor() { editing = false; HiddenEditor?.Invoke(this, EventArgs.Empty); }

@@ -96,6 +96,14 @@ namespace DevExpress.XtraGrid.Views.Grid
         internal bool HasCustomDrawCell => CustomDrawCell != null;
         internal void RaiseCustomDrawCell(RowCellCustomDrawEventArgs e) => CustomDrawCell?.Invoke(this, e);
 
+        /// <summary>The editor item for a cell about to be edited: CustomRowCellEdit, then CustomRowCellEditForEditing, may replace the column's.</summary>
+        internal DevExpress.XtraEditors.Repository.RepositoryItem RaiseCustomRowCellEditForEditing(int rowHandle, GridColumn column, DevExpress.XtraEditors.Repository.RepositoryItem item)
+        {
+            var e = new CustomRowCellEditEventArgs(rowHandle, column, item);
+            CustomRowCellEdit?.Invoke(this, e);
+            CustomRowCellEditForEditing?.Invoke(this, e);
+            return e.RepositoryItem;
+        }
         internal void RaiseRowCellStyle(RowCellStyleEventArgs e) => RowCellStyle?.Invoke(this, e);
         internal void RaiseRowStyle(RowStyleEventArgs e) => RowStyle?.Invoke(this, e);
         internal bool HasStyleHandlers => RowCellStyle != null || RowStyle != null;
