@@ -42,6 +42,7 @@ namespace DevExpress.XtraTreeList
         }
 
         public TreeListNodes Nodes { get; }
+        public DevExpress.XtraEditors.Repository.RepositoryItemCollection RepositoryItems { get; } = new DevExpress.XtraEditors.Repository.RepositoryItemCollection();
         public TreeListColumnCollection Columns { get; }
         public TreeListMultiSelection Selection { get; }
         public TreeListOptionsView OptionsView { get; } = new TreeListOptionsView();
@@ -86,6 +87,23 @@ namespace DevExpress.XtraTreeList
         public event EventHandler DataSourceChanged;
         public event EventHandler ColumnPositionChanged;
         public event LayoutAllowEventHandler BeforeLoadLayout;
+        public event EventHandler SelectionChanged;
+        public event CustomDrawNodeButtonEventHandler CustomDrawNodeButton;
+        public DevExpress.XtraTreeList.ViewInfo.TreeListViewInfo ViewInfo => new DevExpress.XtraTreeList.ViewInfo.TreeListViewInfo(this);
+        internal void RaiseSelectionChanged() => SelectionChanged?.Invoke(this, EventArgs.Empty);
+        public void RefreshCell(TreeListNode node, TreeListColumn column) => RefreshShown();
+        public void RefreshNode(TreeListNode node) => RefreshShown();
+        /// <summary>Moves the node (with its children) under the destination node, or to the root when that is null.</summary>
+        public bool MoveNode(TreeListNode sourceNode, TreeListNode destinationNode)
+        {
+            if (sourceNode == null || sourceNode == destinationNode || (destinationNode != null && destinationNode.HasAsParent(sourceNode))) return false;
+            (sourceNode.ParentNode?.Nodes ?? Nodes).RemoveInternal(sourceNode);
+            sourceNode.ParentNode = destinationNode;
+            (destinationNode?.Nodes ?? Nodes).AddInternal(sourceNode);
+            if (sourceNode.dataRow != null && destinationNode?.dataRow != null) SetNodeValue(sourceNode, null, Prop(destinationNode.dataRow, KeyFieldName), ParentFieldName);
+            RefreshShown();
+            return true;
+        }
 
         // ---- data ----
         public object DataSource
@@ -214,7 +232,7 @@ namespace DevExpress.XtraTreeList
         {
             if (column == null) return "";
             object v = GetNodeValue(node, column);
-            string text = column.Format.GetDisplayText(v);
+            string text = column.ColumnEdit != null ? column.ColumnEdit.GetDisplayText(column.Format.IsEmpty ? null : column.Format, v) : column.Format.GetDisplayText(v);
             if (CustomColumnDisplayText != null)
             {
                 var e = new CustomColumnDisplayTextEventArgs(node, column, v, text);
@@ -396,9 +414,9 @@ namespace DevExpress.XtraTreeList
                 var a = new AppearanceObject();
                 if (first != null) a.Assign(first.AppearanceCell);
                 NodeCellStyle(this, new GetCustomNodeCellStyleEventArgs(n, first, a));
-                if (a.Options.UseBackColor) tn.BackColor = a.BackColor;
-                if (a.Options.UseForeColor) tn.ForeColor = a.ForeColor;
-                if (a.Options.UseFont && a.Font != null) tn.NodeFont = a.Font;
+                if (!a.BackColor.IsEmpty) tn.BackColor = a.BackColor;
+                if (!a.ForeColor.IsEmpty) tn.ForeColor = a.ForeColor;
+                if (DevExpress.XtraGrid.GridControl.FontOf(a) != null) tn.NodeFont = a.Font;
             }
             n.shown = tn;
             target.Add(tn);
@@ -429,7 +447,7 @@ namespace DevExpress.XtraTreeList
                 var menu = new DevExpress.XtraTreeList.Menu.TreeListMenu(this) { MenuType = hit.Node != null ? DevExpress.XtraTreeList.Menu.TreeListMenuType.Node : DevExpress.XtraTreeList.Menu.TreeListMenuType.User };
                 var args = new PopupMenuShowingEventArgs(menu, hit, e.Location);
                 PopupMenuShowing?.Invoke(this, args);
-                if (args.Allow && args.Menu != null && args.Menu.Items.Count > 0) args.Menu.ToContextMenu().Show(view, e.Location);
+                if (args.Allow && args.Menu != null && args.Menu.Items.Count > 0) args.Menu.ShowPopup(view, e.Location);
             };
             view.MouseUp += (s, e) => OnMouseUp(e);
             view.MouseMove += (s, e) => OnMouseMove(e);
@@ -451,8 +469,8 @@ namespace DevExpress.XtraTreeList
         internal TreeListMultiSelection(TreeList owner) { this.owner = owner; }
         public int Count => items.Count;
         public TreeListNode this[int index] => items[index];
-        public void Add(TreeListNode node) { if (node != null && !items.Contains(node)) items.Add(node); }
-        public void Remove(TreeListNode node) => items.Remove(node);
+        public void Add(TreeListNode node) { if (node != null && !items.Contains(node)) { items.Add(node); owner.RaiseSelectionChanged(); } }
+        public void Remove(TreeListNode node) { if (items.Remove(node)) owner.RaiseSelectionChanged(); }
         public bool Contains(TreeListNode node) => items.Contains(node);
         public void Clear() => items.Clear();
         internal void ClearInternal() => items.Clear();

@@ -1,6 +1,7 @@
 // Stands in for DevExpress DevExpress.XtraTreeList: tree list options, appearances, events and hit info.
 using System;
 using System.ComponentModel;
+using System.Linq;
 using System.Drawing;
 using DevExpress.Utils;
 using DevExpress.XtraTreeList.Columns;
@@ -9,6 +10,7 @@ using DevExpress.XtraTreeList.Nodes;
 namespace DevExpress.XtraTreeList
 {
     public enum ScrollVisibility { Auto, Always, Never }
+    public enum TreeListEditorShowMode { Default, MouseDown, MouseUp, Click, MouseDownFocused, DoubleClick }
     public enum DrawFocusRectStyle { None, CellFocus, RowFocus, RowFullFocus }
     public enum FindMode { Default, Always, FindClick }
     public enum FilterMode { Default, Standard, Smart, Extended, ParentBranch, EntireBranch, Matches }
@@ -43,7 +45,7 @@ namespace DevExpress.XtraTreeList
         public bool ExpandNodesOnFiltering { get; set; }
         public bool AllowIndeterminateCheckState { get; set; }
         public bool PopulateServiceColumns { get; set; }
-        public DevExpress.XtraEditors.Controls.EditorShowMode EditorShowMode { get; set; }
+        public TreeListEditorShowMode EditorShowMode { get; set; }
     }
 
     public class TreeListOptionsSelection
@@ -73,6 +75,7 @@ namespace DevExpress.XtraTreeList
         public bool PrintFilledTreeIndent { get; set; }
         public bool PrintTreeButtons { get; set; } = true;
         public bool UsePrintStyles { get; set; } = true;
+        public void Assign(TreeListOptionsPrint source) { PrintFilledTreeIndent = source.PrintFilledTreeIndent; PrintTreeButtons = source.PrintTreeButtons; UsePrintStyles = source.UsePrintStyles; }
     }
 
     public class TreeListOptionsMenu
@@ -215,6 +218,15 @@ namespace DevExpress.XtraTreeList
     }
     public delegate void PopupMenuShowingEventHandler(object sender, PopupMenuShowingEventArgs e);
 
+    public class CustomDrawNodeButtonEventArgs : NodeEventArgs
+    {
+        public CustomDrawNodeButtonEventArgs(TreeListNode node, Rectangle bounds, bool expanded) : base(node) { Bounds = bounds; Expanded = expanded; }
+        public Rectangle Bounds { get; }
+        public bool Expanded { get; }
+        public bool Handled { get; set; }
+    }
+    public delegate void CustomDrawNodeButtonEventHandler(object sender, CustomDrawNodeButtonEventArgs e);
+
     public class CalcNodeHeightEventArgs : NodeEventArgs
     {
         public CalcNodeHeightEventArgs(TreeListNode node, int height) : base(node) { NodeHeight = height; }
@@ -246,5 +258,31 @@ namespace DevExpress.XtraTreeList.Menu
             foreach (DevExpress.Utils.Menu.DXMenuItem i in Items) if (Equals(i.Tag, id)) return i;
             return null;
         }
+    }
+}
+
+namespace DevExpress.XtraTreeList.ViewInfo
+{
+    public class TreeListViewInfo
+    {
+        readonly TreeList treeList;
+        internal TreeListViewInfo(TreeList treeList) { this.treeList = treeList; }
+        public Rectangle Bounds => treeList.ClientRectangle;
+        public ColumnInfo GetColumnInfo(DevExpress.XtraTreeList.Columns.TreeListColumn column) => column == null ? null : new ColumnInfo(column, treeList.ClientRectangle);
+        public ColumnsInfo ColumnsInfo => new ColumnsInfo(this);
+    }
+
+    public class ColumnsInfo
+    {
+        readonly TreeListViewInfo info;
+        internal ColumnsInfo(TreeListViewInfo info) { this.info = info; }
+        public ColumnInfo this[DevExpress.XtraTreeList.Columns.TreeListColumn column] => info.GetColumnInfo(column);
+    }
+
+    public class ColumnInfo
+    {
+        internal ColumnInfo(DevExpress.XtraTreeList.Columns.TreeListColumn column, Rectangle bounds) { Column = column; Bounds = bounds; }
+        public DevExpress.XtraTreeList.Columns.TreeListColumn Column { get; }
+        public Rectangle Bounds { get; }
     }
 }

@@ -95,7 +95,12 @@ namespace DevExpress.XtraGrid.Columns
         /// <summary>The column's first total summary (made on first use).</summary>
         public GridColumnSummaryItem SummaryItem { get { if (Summary.Count == 0) Summary.Add(new GridColumnSummaryItem()); return Summary[0]; } }
 
-        internal string FormatDisplayText(object value) => DisplayFormat.GetDisplayText(value);
+        public DevExpress.XtraEditors.Repository.RepositoryItem ColumnEdit { get; set; }
+        public string ColumnEditName => ColumnEdit?.Name ?? "";
+
+        /// <summary>The value's text: through the column's editor when it has one (the column's format, when set, first).</summary>
+        internal string FormatDisplayText(object value) =>
+            ColumnEdit != null ? ColumnEdit.GetDisplayText(DisplayFormat.IsEmpty ? null : DisplayFormat, value) : DisplayFormat.GetDisplayText(value);
         public int GetBestWidth() => Math.Max(MinWidth, System.Windows.Forms.TextRenderer.MeasureText(GetCaption(), System.Drawing.SystemFonts.DefaultFont).Width + 16);
         public void BestFit() => Width = GetBestWidth();
 
@@ -149,6 +154,9 @@ namespace DevExpress.XtraGrid.Columns
         public ColumnFilterInfo(DevExpress.Data.Filtering.CriteriaOperator criteria) { FilterCriteria = criteria; }
         public DevExpress.Data.Filtering.CriteriaOperator FilterCriteria { get; }
         public string FilterString => DevExpress.Data.Filtering.CriteriaOperator.ToString(FilterCriteria);
+        /// <summary>The compared value when the filter is a single comparison.</summary>
+        public object Value => (FilterCriteria as DevExpress.Data.Filtering.BinaryOperator)?.RightOperand is DevExpress.Data.Filtering.OperandValue v ? v.Value
+            : ((FilterCriteria as DevExpress.Data.Filtering.FunctionOperator)?.Operands.Count > 1 ? ((FilterCriteria as DevExpress.Data.Filtering.FunctionOperator).Operands[1] as DevExpress.Data.Filtering.OperandValue)?.Value : null);
         public static ColumnFilterInfo Empty => new ColumnFilterInfo();
     }
 
