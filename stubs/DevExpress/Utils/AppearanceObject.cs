@@ -1,4 +1,5 @@
 // Stands in for DevExpress.Utils: appearance settings that hold the values set on them.
+using System;
 using System.Drawing;
 using System.Drawing.Drawing2D;
 
@@ -15,10 +16,17 @@ namespace DevExpress.Utils
         public Color BorderColor { get; set; } = Color.Empty;
         public LinearGradientMode GradientMode { get; set; }
         public Image Image { get; set; }
-        public Font Font { get => font ?? Control_DefaultFont; set { font = value; } }
+        public Font Font
+        {
+            get { var f = font ?? Control_DefaultFont; return FontStyleDelta == 0 && FontSizeDelta == 0 ? f : new Font(f.FontFamily, Math.Max(1, f.Size + FontSizeDelta), f.Style | FontStyleDelta); }
+            set { font = value; }
+        }
         public TextOptions TextOptions { get; } = new TextOptions();
         public AppearanceOptions Options { get; } = new AppearanceOptions();
         public string Name { get; set; }
+        public FontStyle FontStyleDelta { get; set; }
+        public float FontSizeDelta { get; set; }
+        public object Clone() { var c = new AppearanceObject(); c.Assign(this); return c; }
         private static Font Control_DefaultFont => System.Windows.Forms.Control.DefaultFont;
         public Font GetFont() => Font;
         public Color GetForeColor() => ForeColor;
@@ -27,7 +35,7 @@ namespace DevExpress.Utils
         {
             if (source == null) return;
             BackColor = source.BackColor; BackColor2 = source.BackColor2; ForeColor = source.ForeColor; BorderColor = source.BorderColor;
-            GradientMode = source.GradientMode; Image = source.Image; font = source.font;
+            GradientMode = source.GradientMode; Image = source.Image; font = source.font; FontStyleDelta = source.FontStyleDelta; FontSizeDelta = source.FontSizeDelta;
             TextOptions.Assign(source.TextOptions); Options.Assign(source.Options);
         }
         public void Reset()

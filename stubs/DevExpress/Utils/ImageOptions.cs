@@ -17,6 +17,11 @@ namespace DevExpress.Utils
         public SvgImageColorizationMode SvgImageColorizationMode { get; set; }
         public bool HasImage => Image != null || SvgImage != null;
         public void Reset() { Image = null; SvgImage = null; ImageIndex = -1; }
+        public void Assign(ImageCollectionImageOptions source)
+        {
+            if (source == null) return;
+            Image = source.Image; ImageIndex = source.ImageIndex; Images = source.Images; SvgImage = source.SvgImage; SvgImageSize = source.SvgImageSize; SvgImageColorizationMode = source.SvgImageColorizationMode;
+        }
     }
 
     public class KeyShortcut

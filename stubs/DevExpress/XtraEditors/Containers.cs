@@ -49,6 +49,8 @@ namespace DevExpress.XtraEditors
             set { visibility = value; split.Panel1Collapsed = value == SplitPanelVisibility.Panel2; split.Panel2Collapsed = value == SplitPanelVisibility.Panel1; }
         }
         public bool ShowCaption { get; set; }
+        public DefaultBoolean ShowSplitGlyph { get; set; }
+        public AppearanceObject Appearance { get; } = new AppearanceObject();
         public LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new LookAndFeel.UserLookAndFeel();
         public Controls.BorderStyles BorderStyle { get; set; }
         public void BeginInit() { }

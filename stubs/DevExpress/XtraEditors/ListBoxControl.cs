@@ -104,6 +104,7 @@ namespace DevExpress.XtraEditors
         public new CheckedListItems Items => new CheckedListItems(this);
         internal ObjectCollection BaseItems => base.Items;
 
+        public object GetItem(int index) => index >= 0 && index < base.Items.Count ? base.Items[index] : null;
         public void CheckAll() { for (int i = 0; i < base.Items.Count; i++) SetItemChecked(i, true); }
         public void UnCheckAll() { for (int i = 0; i < base.Items.Count; i++) SetItemChecked(i, false); }
         public object GetItemValue(int index) { var i = base.Items[index]; return i is ListBoxItem li ? li.Value : i; }

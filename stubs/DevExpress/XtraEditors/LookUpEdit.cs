@@ -61,6 +61,7 @@ namespace DevExpress.XtraEditors.Repository
         public SearchMode SearchMode { get; set; }
         public bool ShowFooter { get; set; } = true;
         public bool CaseSensitiveSearch { get; set; }
+        public bool ImmediatePopup { get; set; }
 
         /// <summary>The rows of the data source (DataView rows for a table).</summary>
         public IList Rows => dataSource == null ? new object[0] : ListBindingHelper.GetList(dataSource, null) as IList ?? new object[0];

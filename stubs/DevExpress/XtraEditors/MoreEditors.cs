@@ -50,6 +50,7 @@ namespace DevExpress.XtraEditors.Controls
     {
         public event EventHandler CollectionChanged;
         public void AddRange(RadioGroupItem[] items) { foreach (var i in items) Add(i); }
+        public RadioGroupItem GetItemByValue(object value) { int i = GetItemIndexByValue(value); return i < 0 ? null : this[i]; }
         public int GetItemIndexByValue(object value) { for (int i = 0; i < Count; i++) if (Equals(this[i].Value, value)) return i; return -1; }
         protected override void InsertItem(int index, RadioGroupItem item) { base.InsertItem(index, item); CollectionChanged?.Invoke(this, EventArgs.Empty); }
         protected override void RemoveItem(int index) { base.RemoveItem(index); CollectionChanged?.Invoke(this, EventArgs.Empty); }
@@ -104,6 +105,7 @@ namespace DevExpress.XtraEditors.Repository
         public void Add(object value, string description) => Add(new CheckedListBoxItem(value, description));
         public void Add(object value, string description, CheckState state, bool enabled) => Add(new CheckedListBoxItem(value, description, state, enabled));
         public void AddRange(CheckedListBoxItem[] items) { foreach (var i in items) Add(i); }
+        public System.Collections.Generic.List<object> GetCheckedValues() => this.Where(i => i.Checked).Select(i => i.Value).ToList();
         public void BeginUpdate() { }
         public void EndUpdate() { }
     }

@@ -95,6 +95,7 @@ namespace DevExpress.XtraEditors
         public event EventHandler ArrowButtonClick;
         public event EventHandler ShowDropDownControl;
         public object DropDownControl { get; set; }
+        public object MenuManager { get; set; }
         public DropDownArrowStyle DropDownArrowStyle { get; set; }
         public bool ActAsDropDown { get; set; }
         public bool ShowArrowButton { get; set; } = true;

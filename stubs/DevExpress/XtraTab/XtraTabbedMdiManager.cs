@@ -17,6 +17,9 @@ namespace DevExpress.XtraTabbedMdi
         public Image Image { get; set; }
         public XtraTab.XtraTabPageImageOptions ImageOptions { get; } = new XtraTab.XtraTabPageImageOptions();
         public bool ShowCloseButton { get; set; } = true;
+        public bool AllowPin { get; set; }
+        public int MaxTabPageWidth { get; set; }
+        public string Tooltip { get; set; }
         public object Tag { get; set; }
         public XtraTab.PageAppearance Appearance { get; } = new XtraTab.PageAppearance();
     }

@@ -50,6 +50,7 @@ namespace DevExpress.Utils.Menu
         public DXMenuCheckItem(string caption) : base(caption) { }
         public DXMenuCheckItem(string caption, bool check) : base(caption) { isChecked = check; }
         public DXMenuCheckItem(string caption, bool check, Image image, EventHandler checkedChanged) : base(caption) { isChecked = check; Image = image; if (checkedChanged != null) CheckedChanged += checkedChanged; }
+        public bool CloseMenuOnClick { get; set; } = true;
         public bool Checked { get => isChecked; set { if (isChecked == value) return; isChecked = value; CheckedChanged?.Invoke(this, EventArgs.Empty); } }
         public event EventHandler CheckedChanged;
         protected override void OnClick() { Checked = !Checked; base.OnClick(); }

@@ -22,6 +22,8 @@ namespace DevExpress.XtraEditors.Repository
         public bool AutoHeight { get; set; } = true;
         public bool ReadOnly { get => readOnly; set { readOnly = value; OnPropertiesChanged(); } }
         public bool AllowFocused { get; set; } = true;
+        public string AccessibleName { get; set; }
+        public string AccessibleDescription { get; set; }
         public BorderStyles BorderStyle { get; set; }
         public FormatInfo DisplayFormat { get; } = new FormatInfo();
         public FormatInfo EditFormat { get; } = new FormatInfo();
@@ -119,6 +121,7 @@ namespace DevExpress.XtraEditors.Repository
         public bool UseMaskAsDisplayFormat { get => Mask.UseMaskAsDisplayFormat; set => Mask.UseMaskAsDisplayFormat = value; }
         public string EditMask { get => Mask.EditMask; set => Mask.EditMask = value; }
         public ContextImageOptions ContextImageOptions { get; } = new ContextImageOptions();
+        public System.Windows.Forms.Padding Padding { get; set; }
         public override string GetDisplayText(FormatInfo format, object editValue)
         {
             if ((editValue == null || editValue is DBNull) && !string.IsNullOrEmpty(NullText)) return NullText;
