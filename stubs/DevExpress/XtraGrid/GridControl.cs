@@ -47,8 +47,9 @@ namespace DevExpress.XtraGrid
             LevelTree = new GridLevelTree(this);
             HookGrid();
             findBox.TextChanged += (s, e) => (mainView as ColumnView)?.ApplyFindFilter(findBox.Text);
-            MainView = new GridView();
+            MainView = defaultView = new GridView();
         }
+        BaseView defaultView;
 
         public BaseView MainView
         {
@@ -56,6 +57,7 @@ namespace DevExpress.XtraGrid
             set
             {
                 if (value == null || value == mainView) return;
+                if (mainView != null && mainView == defaultView) { ViewCollection.Remove(defaultView); defaultView = null; }
                 mainView = value;
                 if (value.GridControl != this) value.GridControl = this;
                 if (!ViewCollection.Contains(value)) ViewCollection.Add(value);
@@ -285,6 +287,19 @@ namespace DevExpress.XtraGrid
             grid.RowPrePaint += (s, e) => { var cv = View; if (cv != null && e.RowIndex < cv.RowCount) cv.OnRowShown(e.RowIndex); };
             grid.CellPainting += (s, e) =>
             {
+                if (e.ColumnIndex < 0 && e.RowIndex >= 0 && mainView is GridView gi && gi.HasCustomDrawRowIndicator)
+                {
+                    var ia = new RowIndicatorCustomDrawEventArgs(e.Graphics, e.CellBounds, new AppearanceObject(), e.RowIndex < gi.RowCount ? e.RowIndex : NewItemRowHandle);
+                    gi.RaiseCustomDrawRowIndicator(ia);
+                    if (!ia.Handled && !string.IsNullOrEmpty(ia.Info.DisplayText))
+                    {
+                        e.PaintBackground(e.CellBounds, true);
+                        TextRenderer.DrawText(e.Graphics, ia.Info.DisplayText, e.CellStyle.Font, e.CellBounds, e.CellStyle.ForeColor, TextFormatFlags.HorizontalCenter | TextFormatFlags.VerticalCenter);
+                        ia.Handled = true;
+                    }
+                    e.Handled = ia.Handled;
+                    return;
+                }
                 if (!(mainView is GridView gv) || !gv.HasCustomDrawCell || e.RowIndex < 0 || e.RowIndex >= gv.RowCount) return;
                 var c = ColumnAt(e.ColumnIndex);
                 if (c == null) return;

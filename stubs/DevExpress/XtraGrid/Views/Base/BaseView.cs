@@ -5,7 +5,7 @@ using System.Windows.Forms;
 
 namespace DevExpress.XtraGrid.Views.Base
 {
-    public abstract class BaseView : Component
+    public abstract class BaseView : Component, ISupportInitialize
     {
         GridControl grid;
         int updateLock;
@@ -47,6 +47,8 @@ namespace DevExpress.XtraGrid.Views.Base
         internal void RaiseGotFocus() => GotFocus?.Invoke(this, EventArgs.Empty);
         internal void RaiseLostFocus() => LostFocus?.Invoke(this, EventArgs.Empty);
 
+        public void BeginInit() => BeginUpdate();
+        public void EndInit() => EndUpdate();
         public virtual void BeginUpdate() { updateLock++; }
         public virtual void EndUpdate() { if (updateLock > 0 && --updateLock == 0) LayoutChanged(); }
         public void BeginDataUpdate() => BeginUpdate();

@@ -94,6 +94,8 @@ namespace DevExpress.XtraGrid.Views.Grid
         internal override void OnColumnAdded(GridColumn column) { base.OnColumnAdded(column); ColumnChanged?.Invoke(this, EventArgs.Empty); }
         public event CustomMasterRowEventHandler MasterRowGetLevelDefaultView;
         internal bool HasCustomDrawCell => CustomDrawCell != null;
+        internal bool HasCustomDrawRowIndicator => CustomDrawRowIndicator != null;
+        internal void RaiseCustomDrawRowIndicator(RowIndicatorCustomDrawEventArgs e) => CustomDrawRowIndicator?.Invoke(this, e);
         internal void RaiseCustomDrawCell(RowCellCustomDrawEventArgs e) => CustomDrawCell?.Invoke(this, e);
 
         /// <summary>The editor item for a cell about to be edited: CustomRowCellEdit, then CustomRowCellEditForEditing, may replace the column's.</summary>
