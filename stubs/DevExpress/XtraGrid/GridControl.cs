@@ -120,12 +120,14 @@ namespace DevExpress.XtraGrid
             try
             {
                 var cols = cv.ShownColumns.ToList();
-                if (!cols.SequenceEqual(shownColumns))
+                bool IsCheck(GridColumn c) => c.ColumnType == typeof(bool) || c.ColumnEdit is DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit;
+                if (!cols.SequenceEqual(shownColumns) || cols.Where((c, i) => IsCheck(c) != grid.Columns[i] is DataGridViewCheckBoxColumn).Any())
                 {
+                    if (inplace != null) CloseInplaceEditor(true);
                     grid.Columns.Clear();
                     foreach (var c in cols)
                     {
-                        DataGridViewColumn dc = c.ColumnType == typeof(bool) || c.ColumnEdit is DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit ? (DataGridViewColumn)new DataGridViewCheckBoxColumn() : new DataGridViewTextBoxColumn();
+                        DataGridViewColumn dc = IsCheck(c) ? (DataGridViewColumn)new DataGridViewCheckBoxColumn() : new DataGridViewTextBoxColumn();
                         dc.Tag = c;
                         dc.SortMode = DataGridViewColumnSortMode.Programmatic;
                         grid.Columns.Add(dc);
