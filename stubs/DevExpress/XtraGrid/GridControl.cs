@@ -97,7 +97,8 @@ namespace DevExpress.XtraGrid
         public void EndUpdate() { if (updateLock > 0) updateLock--; SyncView(); }
         public void ForceInitialize() => SyncView();
         public void RefreshDataSource() { (mainView as ColumnView)?.RefreshData(); SyncView(); }
-        public bool ProcessGridKey(KeyEventArgs e) { OnGridKeyDown(grid, e); return e.Handled; }
+        /// <summary>Raised for each key the grid gets, before the grid acts on it.</summary>
+        public event KeyEventHandler ProcessGridKey;
 
         public void ExportToXlsx(string path) => mainView?.ExportToXlsx(path);
         public void ExportToXls(string path) => mainView?.ExportToXls(path);
@@ -439,6 +440,8 @@ namespace DevExpress.XtraGrid
 
         void OnGridKeyDown(object sender, KeyEventArgs e)
         {
+            ProcessGridKey?.Invoke(this, e);
+            if (e.Handled) return;
             mainView?.RaiseKeyDown(e);
             if (!e.Handled) OnKeyDown(e);
             var cv = View;
