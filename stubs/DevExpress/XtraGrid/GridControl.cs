@@ -101,6 +101,11 @@ namespace DevExpress.XtraGrid
         public event KeyEventHandler ProcessGridKey;
 
         public void ExportToXlsx(string path) => mainView?.ExportToXlsx(path);
+        /// <summary>Export options (of the printing library) only tune the look; the rows written are the same.</summary>
+        public void ExportToXlsx(string path, object options) => mainView?.ExportToXlsx(path);
+        public void ExportToXls(string path, object options) => mainView?.ExportToXls(path);
+        public void ExportToCsv(string path, object options) => mainView?.ExportToCsv(path);
+        public void ExportToPdf(string path, object options) => mainView?.ExportToPdf(path);
         public void ExportToXls(string path) => mainView?.ExportToXls(path);
         public void ExportToCsv(string path) => mainView?.ExportToCsv(path);
         public void ExportToPdf(string path) => mainView?.ExportToPdf(path);

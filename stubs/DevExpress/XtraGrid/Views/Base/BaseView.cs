@@ -62,6 +62,8 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool Focus() { grid?.Focus(); return grid != null; }
 
         public void ExportToXlsx(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Xlsx);
+        public void ExportToXlsx(string path, object options) => ExportToXlsx(path);
+        public void ExportToCsv(string path, object options) => ExportToCsv(path);
         public void ExportToXls(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Xlsx);
         public void ExportToCsv(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Csv);
         public void ExportToHtml(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Html);
