@@ -34,9 +34,7 @@ namespace DevExpress.Data
         public object Item { get; }
         public CustomSummaryProcess SummaryProcess { get; }
         public bool IsTotalSummary { get; }
-        public bool IsGroupSummary => !IsTotalSummary;
         public object TotalValue { get; set; }
-        public bool TotalValueReady { get; set; }
     }
     public delegate void CustomSummaryEventHandler(object sender, CustomSummaryEventArgs e);
 

@@ -15,7 +15,7 @@ namespace DevExpress.Export
 {
     public enum ExportType { Default, DataAware, WYSIWYG }
     public enum PasteMode { Default, Append, Update }
-    enum ExportFormat { Xlsx, Csv, Html, Text }
+    enum ExportFormat { Xlsx, Csv }
 
     static class GridExporter
     {
@@ -34,12 +34,7 @@ namespace DevExpress.Export
             switch (format)
             {
                 case ExportFormat.Xlsx: WriteXlsx(path, header, rows, texts); break;
-                case ExportFormat.Csv: File.WriteAllText(path, string.Join("\r\n", new[] { header }.Concat(texts).Select(r => string.Join(",", r.Select(Csv)))), new UTF8Encoding(true)); break;
-                case ExportFormat.Html:
-                    File.WriteAllText(path, "<html><head><meta charset=\"utf-8\"></head><body><table border=\"1\"><tr>" + string.Concat(header.Select(h => "<th>" + SecurityElement.Escape(h) + "</th>")) + "</tr>"
-                        + string.Concat(texts.Select(r => "<tr>" + string.Concat(r.Select(t => "<td>" + SecurityElement.Escape(t) + "</td>")) + "</tr>")) + "</table></body></html>", Encoding.UTF8);
-                    break;
-                default: File.WriteAllText(path, AsText(header, texts), Encoding.UTF8); break;
+                default: File.WriteAllText(path, string.Join("\r\n", new[] { header }.Concat(texts).Select(r => string.Join(",", r.Select(Csv)))), new UTF8Encoding(true)); break;
             }
         }
 

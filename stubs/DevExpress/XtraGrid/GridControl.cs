@@ -73,9 +73,7 @@ namespace DevExpress.XtraGrid
         public DevExpress.XtraEditors.Repository.RepositoryItemCollection RepositoryItems { get; } = new DevExpress.XtraEditors.Repository.RepositoryItemCollection();
         public DevExpress.Utils.ToolTipController ToolTipController { get; set; }
         public DevExpress.LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new DevExpress.LookAndFeel.UserLookAndFeel();
-        public bool UseEmbeddedNavigator { get; set; }
         public bool IsPrinting => false;
-        public bool ShowOnlyPredefinedDetails { get; set; }
 
         public object DataSource
         {
@@ -103,15 +101,7 @@ namespace DevExpress.XtraGrid
         public void ExportToXlsx(string path) => mainView?.ExportToXlsx(path);
         /// <summary>Export options (of the printing library) only tune the look; the rows written are the same.</summary>
         public void ExportToXlsx(string path, object options) => mainView?.ExportToXlsx(path);
-        public void ExportToXls(string path, object options) => mainView?.ExportToXls(path);
-        public void ExportToCsv(string path, object options) => mainView?.ExportToCsv(path);
-        public void ExportToPdf(string path, object options) => mainView?.ExportToPdf(path);
-        public void ExportToXls(string path) => mainView?.ExportToXls(path);
-        public void ExportToCsv(string path) => mainView?.ExportToCsv(path);
-        public void ExportToPdf(string path) => mainView?.ExportToPdf(path);
-        public void ExportToHtml(string path) => mainView?.ExportToHtml(path);
         public void ShowPrintPreview() => mainView?.ShowPrintPreview();
-        public void ShowRibbonPrintPreview() => mainView?.ShowPrintPreview();
         public void Print() => mainView?.Print();
 
         // ---- showing the main view ----
@@ -639,7 +629,6 @@ namespace DevExpress.XtraGrid
     {
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public Padding Margin { get; set; }
-        public string TextStringFormat { get; set; } = "";
         public bool Visible { get; set; } = true;
     }
 }

@@ -34,7 +34,6 @@ namespace DevExpress.XtraGrid
             }
         }
 
-        public void SetSummary(SummaryItemType summaryType, string displayFormat) { SummaryType = summaryType; DisplayFormat = displayFormat; }
 
         public string GetDisplayText(object value, bool isExport = false)
         {
@@ -54,7 +53,6 @@ namespace DevExpress.XtraGrid
         public GridColumnSummaryItem(SummaryItemType summaryType) { SummaryType = summaryType; }
         public GridColumnSummaryItem(SummaryItemType summaryType, string fieldName, string displayFormat) : base(summaryType, fieldName, displayFormat) { }
         public GridColumnSummaryItem(SummaryItemType summaryType, string fieldName, string displayFormat, object tag) : base(summaryType, fieldName, displayFormat) { Tag = tag; }
-        public string SummaryText => GetDisplayText(SummaryValue);
     }
 
     public class GridGroupSummaryItem : GridSummaryItem

@@ -58,7 +58,6 @@ namespace DevExpress.XtraTreeList
         public TreeListAppearanceCollection AppearancePrint { get; } = new TreeListAppearanceCollection();
         public string KeyFieldName { get; set; } = "ID";
         public string ParentFieldName { get; set; } = "ParentID";
-        public object RootValue { get; set; } = 0;
         public string DataMember { get; set; } = "";
         public int RowHeight { get; set; } = -1;
         public int ColumnPanelRowHeight { get; set; } = -1;
@@ -66,7 +65,6 @@ namespace DevExpress.XtraTreeList
         public object StateImageList { get; set; }
         public object SelectImageList { get; set; }
         public ScrollVisibility HorzScrollVisibility { get; set; }
-        public ScrollVisibility VertScrollVisibility { get; set; }
         public TreeListColumn FocusedColumn { get; set; }
         public bool IsLoading => false;
 
@@ -92,7 +90,6 @@ namespace DevExpress.XtraTreeList
         public DevExpress.XtraTreeList.ViewInfo.TreeListViewInfo ViewInfo => new DevExpress.XtraTreeList.ViewInfo.TreeListViewInfo(this);
         internal void RaiseSelectionChanged() => SelectionChanged?.Invoke(this, EventArgs.Empty);
         public void RefreshCell(TreeListNode node, TreeListColumn column) => RefreshShown();
-        public void RefreshNode(TreeListNode node) => RefreshShown();
         /// <summary>Moves the node (with its children) under the destination node, or to the root when that is null.</summary>
         public bool MoveNode(TreeListNode sourceNode, TreeListNode destinationNode)
         {
@@ -243,7 +240,6 @@ namespace DevExpress.XtraTreeList
         }
 
         public object GetDataRecordByNode(TreeListNode node) => node?.dataRow ?? node?.values;
-        public TreeListNode GetNodeByDataRecord(object record) => AllNodes().FirstOrDefault(n => Equals(n.dataRow, record));
         public TreeListNode FindNodeByKeyID(object keyID) => AllNodes().FirstOrDefault(n => n.dataRow != null && FilterEquals(Prop(n.dataRow, KeyFieldName), keyID));
         public TreeListNode FindNodeByFieldValue(string fieldName, object cellValue) => AllNodes().FirstOrDefault(n => FilterEquals(GetNodeValue(n, fieldName), cellValue));
         public TreeListNode FindNodeByID(int id) => AllNodes().FirstOrDefault(n => n.Id == id);
@@ -287,8 +283,6 @@ namespace DevExpress.XtraTreeList
         public void CollapseAll() { foreach (var n in AllNodes()) n.SetExpanded(false); RefreshShown(); }
         public void ExpandToLevel(int level) { foreach (var n in AllNodes()) n.SetExpanded(n.Level < level); RefreshShown(); }
         public void SelectAll() { foreach (var n in VisibleNodes()) Selection.Add(n); }
-        public void CheckAll() { foreach (var n in AllNodes()) n.Checked = true; }
-        public void UncheckAll() { foreach (var n in AllNodes()) n.Checked = false; }
         internal bool RaiseBeforeExpand(TreeListNode n) { var e = new BeforeExpandEventArgs(n); BeforeExpand?.Invoke(this, e); return e.CanExpand; }
         internal bool RaiseBeforeCollapse(TreeListNode n) { var e = new BeforeCollapseEventArgs(n); BeforeCollapse?.Invoke(this, e); return e.CanCollapse; }
         internal void OnNodeExpandedChanged(TreeListNode n)
@@ -371,8 +365,6 @@ namespace DevExpress.XtraTreeList
             ColumnPositionChanged?.Invoke(this, EventArgs.Empty);
         }
         public void ExportToXlsx(string path) => Export(path, DevExpress.Export.ExportFormat.Xlsx);
-        public void ExportToXls(string path) => Export(path, DevExpress.Export.ExportFormat.Xlsx);
-        public void ExportToCsv(string path) => Export(path, DevExpress.Export.ExportFormat.Csv);
         void Export(string path, DevExpress.Export.ExportFormat format)
         {
             var cols = Columns.Cast<TreeListColumn>().Where(c => c.Visible).OrderBy(c => c.VisibleIndex).ToList();

@@ -26,7 +26,6 @@ namespace DevExpress.XtraTreeList
         public bool ShowVertLines { get; set; } = true;
         public bool ShowColumns { get; set; } = true;
         public bool ShowCheckBoxes { get; set; }
-        public bool ShowRoot { get; set; } = true;
         public bool ShowButtons { get; set; } = true;
         public bool EnableAppearanceEvenRow { get; set; }
         public bool EnableAppearanceOddRow { get; set; }
@@ -44,7 +43,6 @@ namespace DevExpress.XtraTreeList
         public bool AutoNodeHeight { get; set; } = true;
         public bool ExpandNodesOnFiltering { get; set; }
         public bool AllowIndeterminateCheckState { get; set; }
-        public bool PopulateServiceColumns { get; set; }
         public TreeListEditorShowMode EditorShowMode { get; set; }
     }
 
@@ -53,7 +51,6 @@ namespace DevExpress.XtraTreeList
         public bool EnableAppearanceFocusedCell { get; set; } = true;
         public bool EnableAppearanceFocusedRow { get; set; } = true;
         public bool MultiSelect { get; set; }
-        public bool InvertSelection { get; set; }
     }
 
     public class TreeListOptionsFind
@@ -87,7 +84,6 @@ namespace DevExpress.XtraTreeList
 
     public class TreeListOptionsFilter
     {
-        public bool AllowFilterEditor { get; set; } = true;
         public bool AllowAutoFilterConditionChange { get; set; } = true;
         public bool ExpandNodesOnFiltering { get; set; }
         public FilterMode FilterMode { get; set; }

@@ -27,7 +27,6 @@ namespace DevExpress.Data.Filtering
         public static CriteriaOperator Or(params CriteriaOperator[] operands) => GroupOperator.Combine(GroupOperatorType.Or, operands);
         public static CriteriaOperator And(IEnumerable<CriteriaOperator> operands) => And(operands.ToArray());
         public static CriteriaOperator Or(IEnumerable<CriteriaOperator> operands) => Or(operands.ToArray());
-        public static bool CriterionEquals(CriteriaOperator a, CriteriaOperator b) => ToString(a) == ToString(b);
 
         public static CriteriaOperator operator &(CriteriaOperator a, CriteriaOperator b) => And(a, b);
         public static CriteriaOperator operator |(CriteriaOperator a, CriteriaOperator b) => Or(a, b);

@@ -131,20 +131,15 @@ namespace DevExpress.XtraGrid.Columns
         public bool ShowInExpressionEditor { get; set; } = true;
         public bool TabStop { get; set; } = true;
         public bool Printable { get; set; } = true;
-        public bool ImmediateUpdateRowPosition { get; set; } = true;
     }
 
     public class OptionsColumnFilter
     {
         public bool AllowFilter { get; set; } = true;
         public bool AllowAutoFilter { get; set; } = true;
-        public bool ImmediateUpdateAutoFilter { get; set; } = true;
-        public bool ShowEmptyDateFilter { get; set; }
         public DevExpress.XtraGrid.Columns.AutoFilterCondition AutoFilterCondition { get; set; }
-        public DevExpress.XtraGrid.Columns.FilterPopupMode FilterPopupMode { get; set; }
     }
     public enum AutoFilterCondition { Default, Like, Equals, Contains, BeginsWith, EndsWith, Greater, Less }
-    public enum FilterPopupMode { Default, List, CheckedList, DateSmart, Excel }
 
     /// <summary>A column's filter: a criteria over the rows.</summary>
     public class ColumnFilterInfo

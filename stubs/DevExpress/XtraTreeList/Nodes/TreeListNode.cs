@@ -37,8 +37,6 @@ namespace DevExpress.XtraTreeList.Nodes
         public bool Focused => TreeList.FocusedNode == this;
         public TreeListNode FirstNode => Nodes.FirstNode;
         public TreeListNode LastNode => Nodes.LastNode;
-        public TreeListNode PrevNode { get { int i = Owner.IndexOf(this); return i > 0 ? Owner[i - 1] : null; } }
-        public TreeListNode NextNode { get { int i = Owner.IndexOf(this); return i >= 0 && i + 1 < Owner.Count ? Owner[i + 1] : null; } }
 
         public bool Expanded
         {

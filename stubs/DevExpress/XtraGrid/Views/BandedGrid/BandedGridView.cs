@@ -38,7 +38,6 @@ namespace DevExpress.XtraGrid.Views.BandedGrid
     public class BandedViewAppearances : GridViewAppearances
     {
         public AppearanceObject BandPanel { get; } = new AppearanceObject();
-        public AppearanceObject BandPanelBackground { get; } = new AppearanceObject();
     }
 
     public class GridBand
@@ -57,7 +56,6 @@ namespace DevExpress.XtraGrid.Views.BandedGrid
         public GridBandColumnCollection Columns { get; }
         public GridBandCollection Children { get; }
         public AppearanceObject AppearanceHeader { get; } = new AppearanceObject();
-        public GridBandOptions OptionsBand { get; } = new GridBandOptions();
     }
 
     public class GridBandOptions
@@ -76,7 +74,6 @@ namespace DevExpress.XtraGrid.Views.BandedGrid
         public GridBand this[int index] => (GridBand)InnerList[index];
         public GridBand this[string name] => InnerList.Cast<GridBand>().FirstOrDefault(b => b.Name == name);
         public GridBand Add(GridBand band) { band.view = View; band.ParentBand = parent; InnerList.Add(band); View?.LayoutChanged(); return band; }
-        public GridBand AddBand(string caption) => Add(new GridBand { Caption = caption });
         public void AddRange(GridBand[] bands) { foreach (var b in bands) Add(b); }
         public int IndexOf(GridBand band) => InnerList.IndexOf(band);
         public bool Contains(GridBand band) => InnerList.Contains(band);
@@ -123,7 +120,6 @@ namespace DevExpress.XtraGrid.Views.BandedGrid
         public GridBand OwnerBand { get; internal set; }
         public int RowIndex { get; set; }
         public int RowCount { get; set; } = 1;
-        public bool AutoFillDown { get; set; }
         public int ColVIndex { get => colVIndex; set { colVIndex = value; View?.LayoutChanged(); } }
     }
 }

@@ -15,8 +15,6 @@ namespace DevExpress.XtraGrid.Views.Base
         public string Name { get; set; } = "";
         public object Tag { get; set; }
         public BaseView SourceView { get; internal set; }
-        public BaseView ParentView => SourceView;
-        public bool IsDetailView => SourceView != null;
         public virtual bool IsEditing => false;
         public bool IsLoading => false;
         protected bool IsLocked => updateLock > 0;
@@ -64,13 +62,8 @@ namespace DevExpress.XtraGrid.Views.Base
         public void ExportToXlsx(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Xlsx);
         public void ExportToXlsx(string path, object options) => ExportToXlsx(path);
         public void ExportToCsv(string path, object options) => ExportToCsv(path);
-        public void ExportToXls(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Xlsx);
         public void ExportToCsv(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Csv);
-        public void ExportToHtml(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Html);
-        public void ExportToText(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Text);
-        public void ExportToPdf(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Text);
         public void ShowPrintPreview() => DevExpress.Export.GridExporter.Preview(this);
-        public void ShowRibbonPrintPreview() => ShowPrintPreview();
         public void Print() => DevExpress.Export.GridExporter.Preview(this);
     }
 }

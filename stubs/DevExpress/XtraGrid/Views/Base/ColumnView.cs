@@ -258,7 +258,6 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool IsDataRow(int rowHandle) => rowHandle >= 0 && rowHandle < RowCount;
         public virtual bool IsGroupRow(int rowHandle) => false;
         public bool IsNewItemRow(int rowHandle) => rowHandle == GridControl.NewItemRowHandle;
-        public bool IsFilterRow(int rowHandle) => rowHandle == GridControl.AutoFilterRowHandle;
         public bool IsRowVisible(int rowHandle) => IsDataRow(rowHandle);
         public int GetVisibleIndex(int rowHandle) => IsDataRow(rowHandle) ? rowHandle : -1;
         public int GetVisibleRowHandle(int visibleIndex) => IsDataRow(visibleIndex) ? visibleIndex : GridControl.InvalidRowHandle;
@@ -324,7 +323,6 @@ namespace DevExpress.XtraGrid.Views.Base
         public object GetFocusedRowCellValue(GridColumn column) => GetRowCellValue(FocusedRowHandle, column);
         public object GetFocusedRowCellValue(string fieldName) => GetRowCellValue(FocusedRowHandle, fieldName);
         public object GetFocusedValue() => GetRowCellValue(FocusedRowHandle, FocusedColumn);
-        public object FocusedValue => GetFocusedValue();
 
         public string GetRowCellDisplayText(int rowHandle, GridColumn column)
         {
@@ -340,7 +338,6 @@ namespace DevExpress.XtraGrid.Views.Base
         }
         public string GetFocusedRowCellDisplayText(GridColumn column) => GetRowCellDisplayText(FocusedRowHandle, column);
         public string GetFocusedRowCellDisplayText(string fieldName) => GetRowCellDisplayText(FocusedRowHandle, fieldName);
-        public string GetFocusedDisplayText() => GetRowCellDisplayText(FocusedRowHandle, FocusedColumn);
 
         internal string GetDisplayText(GridColumn column, object value, int listIndex)
         {
@@ -390,7 +387,6 @@ namespace DevExpress.XtraGrid.Views.Base
         object modifiedRow;
         public void SetFocusedRowCellValue(GridColumn column, object value) => SetRowCellValue(FocusedRowHandle, column, value);
         public void SetFocusedRowCellValue(string fieldName, object value) => SetRowCellValue(FocusedRowHandle, fieldName, value);
-        public void SetFocusedValue(object value) => SetRowCellValue(FocusedRowHandle, FocusedColumn, value);
 
         // ---- focus ----
         public int FocusedRowHandle
@@ -428,7 +424,6 @@ namespace DevExpress.XtraGrid.Views.Base
         public void MoveFirst() => FocusedRowHandle = 0;
         public void MoveLast() => FocusedRowHandle = RowCount - 1;
         public void MoveNext() { if (FocusedRowHandle + 1 < RowCount) FocusedRowHandle = FocusedRowHandle + 1; }
-        public void MovePrev() { if (FocusedRowHandle > 0) FocusedRowHandle = FocusedRowHandle - 1; }
         public void MoveBy(int delta) => FocusedRowHandle = Math.Max(0, Math.Min(RowCount - 1, FocusedRowHandle + delta));
         public void MakeRowVisible(int rowHandle) => GridControl?.MakeRowVisible(rowHandle);
         public void MakeRowVisible(int rowHandle, bool invalidate) => MakeRowVisible(rowHandle);
@@ -650,7 +645,6 @@ namespace DevExpress.XtraGrid.Views.Base
         public CriteriaOperator Criteria => view.ActiveFilterCriteria;
         public bool IsEmpty => ReferenceEquals(view.ActiveFilterCriteria, null);
         public void Clear() => view.ClearColumnsFilter();
-        public void NonColumnFilter(string filter) => view.ActiveFilterString = filter;
         public void Add(GridColumn column, ColumnFilterInfo filter) { column.FilterInfo = filter; }
         List<ViewColumnFilterInfo> Items => view.Columns.Cast<GridColumn>().Where(c => c.FilterInfo.FilterCriteria != null).Select(c => new ViewColumnFilterInfo(c, c.FilterInfo)).ToList();
         public int Count => Items.Count;
@@ -672,25 +666,10 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool AutoPopulateColumns { get; set; } = true;
         public bool AllowAddRows { get; set; } = true;
         public bool AllowDeleteRows { get; set; } = true;
-        public bool FocusLeaveOnTab { get; set; }
-        public bool AutoSelectAllInEditor { get; set; } = true;
-        public bool AllowIncrementalSearch { get; set; }
-        public bool CacheValuesOnRowUpdating { get; set; }
-        public bool ImmediateUpdateRowPosition { get; set; } = true;
-        public bool KeepFocusedRowOnUpdate { get; set; } = true;
         public bool AutoExpandAllGroups { get; set; }
-        public bool AllowFixedGroups { get; set; }
-        public bool AllowPixelScrolling { get; set; }
-        public bool AllowPartialRedrawOnScrolling { get; set; }
-        public bool AllowValidationErrors { get; set; }
-        public bool SmartVertScrollBar { get; set; }
-        public bool AutoUpdateTotalSummary { get; set; } = true;
         public bool CopyToClipboardWithColumnHeaders { get; set; } = true;
-        public bool KeepGroupExpandedOnSorting { get; set; }
         public DevExpress.Utils.EditorShowMode EditorShowMode { get; set; }
         public DevExpress.XtraGrid.Views.Grid.GridEditingMode EditingMode { get; set; }
-        public DevExpress.Utils.DefaultBoolean AllowAddRowsDefault { get; set; }
-        public DevExpress.Utils.DefaultBoolean AllowSortAnimation { get; set; }
     }
 
     public class ColumnViewOptionsSelection
@@ -700,13 +679,10 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool EnableAppearanceFocusedRow { get; set; } = true;
         public bool EnableAppearanceHideSelection { get; set; } = true;
         public bool EnableAppearanceHotTrackedRow { get; set; }
-        public bool InvertSelection { get; set; }
-        public bool UseIndicatorForSelection { get; set; } = true;
         public DevExpress.XtraGrid.Views.Grid.GridMultiSelectMode MultiSelectMode { get; set; }
         public int CheckBoxSelectorColumnWidth { get; set; }
         public bool ShowCheckBoxSelectorInColumnHeader { get; set; }
         public DevExpress.Utils.DefaultBoolean AllowContentSelection { get; set; }
-        public bool ResetSelectionClickOutsideCheckboxSelector { get; set; }
     }
 
     public class ColumnViewOptionsFind
@@ -717,9 +693,6 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool ShowFindButton { get; set; } = true;
         public bool ShowClearButton { get; set; } = true;
         public bool ShowSearchNavButtons { get; set; } = true;
-        public bool ClearFindOnClose { get; set; } = true;
-        public bool HighlightFindResults { get; set; } = true;
-        public bool SearchInPreview { get; set; }
         public string FindNullPrompt { get; set; } = "";
         public string FindFilterColumns { get; set; } = "*";
         public int FindDelay { get; set; } = 1000;

@@ -48,10 +48,8 @@ namespace DevExpress.XtraGrid.Views.Grid
         public string GroupFormat { get; set; } = "{0}: [#image]{1} {2}";
         public string NewItemRowText { get; set; } = "";
         public string ViewCaption { get; set; } = "";
-        public string LevelName { get; set; } = "";
         public DrawFocusRectStyle FocusRectStyle { get; set; }
         public ScrollVisibility HorzScrollVisibility { get; set; }
-        public ScrollVisibility VertScrollVisibility { get; set; }
         public GridState State => IsEditing ? GridState.Editing : GridState.Normal;
         public int GroupCount => Columns.Cast<GridColumn>().Count(c => c.GroupIndex >= 0);
         public bool IsFindPanelVisible { get; private set; }
@@ -65,13 +63,11 @@ namespace DevExpress.XtraGrid.Views.Grid
         public event RowIndicatorCustomDrawEventHandler CustomDrawRowIndicator;
         public event ColumnHeaderCustomDrawEventHandler CustomDrawColumnHeader;
         public event CustomRowCellEditEventHandler CustomRowCellEdit;
-        public event CustomRowCellEditEventHandler CustomRowCellEditForEditing;
         public event RowHeightEventHandler CalcRowHeight;
         public event GridMenuItemClickEventHandler GridMenuItemClick;
         public event EventHandler ColumnPositionChanged;
         public event EventHandler ColumnWidthChanged;
         public event EventHandler EndSorting;
-        public event EventHandler EndGrouping;
         public event LayoutAllowEventHandler BeforeLoadLayout;
         public event DevExpress.XtraEditors.Controls.BaseContainerValidateEditorEventHandler ValidatingEditor;
         public event DevExpress.XtraEditors.Controls.InvalidValueExceptionEventHandler InvalidValueException;
@@ -92,18 +88,16 @@ namespace DevExpress.XtraGrid.Views.Grid
         internal void RaiseTopRowChanged(int top) { TopRowIndex = top; TopRowChanged?.Invoke(this, EventArgs.Empty); }
         public override void LayoutChanged() { base.LayoutChanged(); if (!IsLocked) Layout?.Invoke(this, EventArgs.Empty); }
         internal override void OnColumnAdded(GridColumn column) { base.OnColumnAdded(column); ColumnChanged?.Invoke(this, EventArgs.Empty); }
-        public event CustomMasterRowEventHandler MasterRowGetLevelDefaultView;
         internal bool HasCustomDrawCell => CustomDrawCell != null;
         internal bool HasCustomDrawRowIndicator => CustomDrawRowIndicator != null;
         internal void RaiseCustomDrawRowIndicator(RowIndicatorCustomDrawEventArgs e) => CustomDrawRowIndicator?.Invoke(this, e);
         internal void RaiseCustomDrawCell(RowCellCustomDrawEventArgs e) => CustomDrawCell?.Invoke(this, e);
 
-        /// <summary>The editor item for a cell about to be edited: CustomRowCellEdit, then CustomRowCellEditForEditing, may replace the column's.</summary>
+        /// <summary>The editor item for a cell about to be edited: CustomRowCellEdit may replace the column's.</summary>
         internal DevExpress.XtraEditors.Repository.RepositoryItem RaiseCustomRowCellEditForEditing(int rowHandle, GridColumn column, DevExpress.XtraEditors.Repository.RepositoryItem item)
         {
             var e = new CustomRowCellEditEventArgs(rowHandle, column, item);
             CustomRowCellEdit?.Invoke(this, e);
-            CustomRowCellEditForEditing?.Invoke(this, e);
             return e.RepositoryItem;
         }
         internal void RaiseRowCellStyle(RowCellStyleEventArgs e) => RowCellStyle?.Invoke(this, e);
@@ -138,7 +132,6 @@ namespace DevExpress.XtraGrid.Views.Grid
         public int GetDataRowHandleByGroupRowHandle(int groupRowHandle) => groupRowHandle;
         public void InvalidateRows() => GridControl?.SyncView();
         public void InvalidateRow(int rowHandle) => GridControl?.SyncView();
-        public void InvalidateRowCell(int rowHandle, GridColumn column) => GridControl?.SyncView();
         public void ShowEditorByKeyPress(KeyPressEventArgs e) => ShowEditor();
         public void BeginSort() => BeginUpdate();
         public void EndSort() { EndUpdate(); RaiseEndSorting(); }
@@ -179,8 +172,6 @@ namespace DevExpress.XtraGrid.Views.Grid
             if (string.IsNullOrEmpty(errorText)) columnErrors.Remove(column); else columnErrors[column] = errorText;
             GridControl?.SyncView();
         }
-        public string GetColumnError(GridColumn column) => ReferenceEquals(GetFocusedRow(), errorRow) && column != null && columnErrors.TryGetValue(column, out var t) ? t : "";
-        public bool HasColumnErrors => ReferenceEquals(GetFocusedRow(), errorRow) && columnErrors.Count > 0;
         public void ClearColumnErrors() { columnErrors.Clear(); GridControl?.SyncView(); }
         internal string GetCellError(int rowHandle, GridColumn column) => column != null && errorRow != null && ReferenceEquals(GetRow(rowHandle), errorRow) && columnErrors.TryGetValue(column, out var t) ? t : "";
 
@@ -196,7 +187,6 @@ namespace DevExpress.XtraGrid.Views.Grid
         }
         public bool IsCellSelected(int rowHandle, GridColumn column) => selectedCells.Contains((GetRow(rowHandle), column)) || OptionsSelection.MultiSelectMode != GridMultiSelectMode.CellSelect && IsRowSelected(rowHandle);
         public void SelectCell(int rowHandle, GridColumn column) { var r = GetRow(rowHandle); if (r != null && column != null) selectedCells.Add((r, column)); }
-        public void UnselectCell(int rowHandle, GridColumn column) => selectedCells.Remove((GetRow(rowHandle), column));
         public void SelectCells(int startRowHandle, GridColumn startColumn, int endRowHandle, GridColumn endColumn)
         {
             var cols = VisibleColumnsList.ToList();
@@ -218,7 +208,6 @@ namespace DevExpress.XtraGrid.Views.Grid
         public void ShowFindPanel() { IsFindPanelVisible = true; OptionsFind.AlwaysVisible = true; GridControl?.SyncView(); }
         public void HideFindPanel() { IsFindPanelVisible = false; ClearFindFilter(); GridControl?.SyncView(); }
         public void ShowCustomization() { }
-        public void HideCustomization() { }
         public void ShowLoadingPanel() { }
         public void HideLoadingPanel() { }
         public void CopyToClipboard()
@@ -358,17 +347,11 @@ namespace DevExpress.XtraGrid.Views.Grid
     public class GridOptionsLayout
     {
         public bool StoreVisualOptions { get; set; } = true;
-        public bool StoreAllOptions { get; set; }
-        public bool StoreDataSettings { get; set; } = true;
         public string LayoutVersion { get; set; } = "";
         public OptionsColumnLayout Columns { get; } = new OptionsColumnLayout();
     }
     public class OptionsColumnLayout
     {
-        public bool StoreAllOptions { get; set; }
-        public bool StoreAppearance { get; set; }
-        public bool StoreLayout { get; set; } = true;
-        public bool AddNewColumns { get; set; } = true;
         public bool RemoveOldColumns { get; set; } = true;
     }
 
@@ -376,7 +359,6 @@ namespace DevExpress.XtraGrid.Views.Grid
     {
         public bool EnterMoveNextColumn { get; set; }
         public bool AutoFocusNewRow { get; set; }
-        public bool AutoMoveRowFocus { get; set; } = true;
     }
 
     public class GridOptionsClipboard
@@ -388,8 +370,6 @@ namespace DevExpress.XtraGrid.Views.Grid
     public class GridOptionsScrollAnnotations
     {
         public DefaultBoolean ShowSelectedRows { get; set; }
-        public DefaultBoolean ShowFocusedRow { get; set; }
-        public DefaultBoolean ShowErrors { get; set; }
     }
 
     public class GridOptionsEditForm
@@ -443,7 +423,6 @@ namespace DevExpress.XtraGrid.Views.Grid
         public void Add(GridColumnSortInfo info) => Add(info.Column, info.SortOrder);
         public void Add(GridColumn column, ColumnSortOrder order) { column.SortIndex = Count; column.SortOrder = order; view.RaiseEndSorting(); }
         public void AddRange(GridColumnSortInfo[] infos) { foreach (var i in infos) Add(i); }
-        public void ClearAndAddRange(GridColumnSortInfo[] infos) { Clear(); AddRange(infos); }
         public IEnumerator GetEnumerator() => Sorted.Select(c => new GridColumnSortInfo(c, c.SortOrder)).GetEnumerator();
     }
 

@@ -120,8 +120,6 @@ namespace DevExpress.XtraGrid.Views.Tile
         public AppearanceObject Normal { get; } = new AppearanceObject();
         public AppearanceObject Selected { get; } = new AppearanceObject();
         public AppearanceObject Focused { get; } = new AppearanceObject();
-        public AppearanceObject Hovered { get; } = new AppearanceObject();
-        public AppearanceObject Pressed { get; } = new AppearanceObject();
     }
 }
 

@@ -49,12 +49,9 @@ namespace DevExpress.XtraGrid.Views.WinExplorer
     {
         public GridColumn TextColumn { get; set; }
         public GridColumn DescriptionColumn { get; set; }
-        public GridColumn SmallImageColumn { get; set; }
         public GridColumn MediumImageColumn { get; set; }
         public GridColumn LargeImageColumn { get; set; }
-        public GridColumn ExtraLargeImageColumn { get; set; }
         public GridColumn CheckBoxColumn { get; set; }
-        public GridColumn GroupColumn { get; set; }
     }
 
     public class WinExplorerViewOptionsView
@@ -62,7 +59,6 @@ namespace DevExpress.XtraGrid.Views.WinExplorer
         public WinExplorerViewStyle Style { get; set; }
         public bool ShowCheckBoxes { get; set; }
         public bool ShowViewCaption { get; set; }
-        public bool ShowExpandCollapseButtons { get; set; }
     }
 
     public class WinExplorerViewOptionsViewStyles
@@ -78,11 +74,8 @@ namespace DevExpress.XtraGrid.Views.WinExplorer
     {
         public System.Drawing.Size ImageSize { get; set; }
         public int ItemWidth { get; set; }
-        public Padding ContentMargins { get; set; }
         public int HorizontalIndent { get; set; }
         public int VerticalIndent { get; set; }
-        public int MaxDescriptionLineCount { get; set; }
-        public DefaultBoolean AllowDrawCheckBoxes { get; set; }
     }
 
     public class WinExplorerViewAppearances

@@ -11,21 +11,14 @@ namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
     public class GridHitInfo
     {
         public GridHitInfo() { }
-        internal GridHitInfo(GridHitTest hitTest, int rowHandle, GridColumn column, Point hitPoint) { HitTest = hitTest; RowHandle = rowHandle; Column = column; HitPoint = hitPoint; }
+        internal GridHitInfo(GridHitTest hitTest, int rowHandle, GridColumn column, Point hitPoint) { HitTest = hitTest; RowHandle = rowHandle; Column = column; }
         public GridHitTest HitTest { get; } = GridHitTest.None;
         public int RowHandle { get; } = GridControl.InvalidRowHandle;
         public GridColumn Column { get; }
-        public Point HitPoint { get; }
         public bool IsValid => HitTest != GridHitTest.None;
         public bool InRow => HitTest == GridHitTest.Row || HitTest == GridHitTest.RowCell || HitTest == GridHitTest.RowIndicator;
         public bool InRowCell => HitTest == GridHitTest.RowCell;
-        public bool InDataRow => InRow && RowHandle >= 0;
-        public bool InGroupRow => false;
-        public bool InColumn => HitTest == GridHitTest.Column;
         public bool InColumnPanel => HitTest == GridHitTest.Column || HitTest == GridHitTest.ColumnPanel;
-        public bool InFooter => HitTest == GridHitTest.Footer;
-        public bool InGroupPanel => HitTest == GridHitTest.GroupPanel;
-        public bool InFilterPanel => HitTest == GridHitTest.FilterPanel;
     }
 
     public class GridViewInfo : DevExpress.XtraGrid.Views.Base.ViewInfo.BaseViewInfo
