@@ -106,7 +106,8 @@ namespace DevExpress.XtraGrid.Views.Base
         {
             if (e.ListChangedType == ListChangedType.PropertyDescriptorAdded || e.ListChangedType == ListChangedType.PropertyDescriptorDeleted || e.ListChangedType == ListChangedType.PropertyDescriptorChanged)
                 props = ListBindingHelper.GetListItemProperties(list);
-            dirty = true;
+            // A changed value moves no row unless the rows are filtered or sorted.
+            if (e.ListChangedType != ListChangedType.ItemChanged || OrdersRows) dirty = true;
             if (!IsLocked) GridControl?.SyncView();
         }
 
@@ -143,6 +144,9 @@ namespace DevExpress.XtraGrid.Views.Base
             focusedListIndex = idx >= 0 ? rows[idx] : -1;
             if (oldCount != rows.Count) RowCountChanged?.Invoke(this, EventArgs.Empty);
         }
+
+        bool OrdersRows => (ActiveFilterEnabled && !ReferenceEquals(activeFilter, null)) || findFilterText.Trim().Length > 0 || CustomRowFilter != null
+            || Columns.Cast<GridColumn>().Any(c => c.FilterInfo.FilterCriteria != null || c.SortOrder != ColumnSortOrder.None || c.GroupIndex >= 0);
 
         List<int> BuildRows()
         {
