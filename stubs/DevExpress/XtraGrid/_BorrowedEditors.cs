@@ -15,16 +15,3 @@ namespace DevExpress.XtraEditors
     public enum TileControlScrollMode { Default, ScrollBar, ScrollButtons, None, Touch }
 }
 
-namespace DevExpress.XtraEditors.Repository
-{
-    /// <summary>The repository items a grid or tree list owns.</summary>
-    public class RepositoryItemCollection : System.Collections.CollectionBase
-    {
-        public RepositoryItem this[int index] => (RepositoryItem)InnerList[index];
-        public int Add(RepositoryItem item) => InnerList.Contains(item) ? InnerList.IndexOf(item) : InnerList.Add(item);
-        public void AddRange(RepositoryItem[] items) { foreach (var i in items) Add(i); }
-        public bool Contains(RepositoryItem item) => InnerList.Contains(item);
-        public void Remove(RepositoryItem item) => InnerList.Remove(item);
-        public int IndexOf(RepositoryItem item) => InnerList.IndexOf(item);
-    }
-}

@@ -193,6 +193,7 @@ namespace DevExpress.XtraPivotGrid.Localization
     {
         static PivotGridLocalizer active = new PivotGridLocalizer();
         public static PivotGridLocalizer Active { get => active; set => active = value ?? new PivotGridLocalizer(); }
+        public override string GetLocalizedString(PivotGridStringId id) => DevExpress.XtraGrid.Localization.DefaultTexts.Get(id.ToString());
     }
 }
 

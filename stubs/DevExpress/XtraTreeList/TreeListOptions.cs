@@ -192,8 +192,9 @@ namespace DevExpress.XtraTreeList
 
     public class CustomDrawNodeCellEventArgs : EventArgs
     {
-        public CustomDrawNodeCellEventArgs(TreeListNode node, TreeListColumn column, AppearanceObject appearance, Rectangle bounds, string cellText)
-        { Node = node; Column = column; Appearance = appearance; Bounds = bounds; CellText = cellText; }
+        public CustomDrawNodeCellEventArgs(DevExpress.Utils.Drawing.GraphicsCache cache, TreeListNode node, TreeListColumn column, AppearanceObject appearance, Rectangle bounds, string cellText)
+        { Cache = cache; Node = node; Column = column; Appearance = appearance; Bounds = bounds; CellText = cellText; }
+        public DevExpress.Utils.Drawing.GraphicsCache Cache { get; }
         public TreeListNode Node { get; }
         public TreeListColumn Column { get; }
         public AppearanceObject Appearance { get; }

@@ -10,6 +10,7 @@ namespace DevExpress.XtraGrid.Localization
     {
         static GridLocalizer active = new GridLocalizer();
         public static GridLocalizer Active { get => active; set => active = value ?? new GridLocalizer(); }
+        public override string GetLocalizedString(GridStringId id) => DefaultTexts.Get(id.ToString());
     }
 
     /// <summary>English texts of the ids the project reads.</summary>

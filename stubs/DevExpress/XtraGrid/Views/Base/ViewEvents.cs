@@ -93,8 +93,9 @@ namespace DevExpress.XtraGrid.Views.Base
 
     public class CustomDrawEventArgs : EventArgs
     {
-        public CustomDrawEventArgs(Graphics graphics, Rectangle bounds, AppearanceObject appearance) { Graphics = graphics; Bounds = bounds; Appearance = appearance; }
+        public CustomDrawEventArgs(Graphics graphics, Rectangle bounds, AppearanceObject appearance) { Graphics = graphics; Bounds = bounds; Appearance = appearance; Cache = new DevExpress.Utils.Drawing.GraphicsCache(graphics); }
         public Graphics Graphics { get; }
+        public DevExpress.Utils.Drawing.GraphicsCache Cache { get; }
         public Rectangle Bounds { get; }
         public AppearanceObject Appearance { get; }
         public bool Handled { get; set; }
