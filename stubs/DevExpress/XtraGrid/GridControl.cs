@@ -108,8 +108,19 @@ namespace DevExpress.XtraGrid
         ColumnView View => mainView as ColumnView;
         List<GridColumn> shownColumns = new List<GridColumn>();
 
+        bool syncPending;
+        /// <summary>Shows the view's rows once the current burst of data changes is over.</summary>
+        internal void ScheduleSync()
+        {
+            if (syncPending) return;
+            syncPending = true;
+            if (IsHandleCreated) BeginInvoke((Action)(() => { if (syncPending) SyncView(); }));
+        }
+        protected override void OnHandleCreated(EventArgs e) { base.OnHandleCreated(e); SyncView(); }
+
         internal void SyncView()
         {
+            syncPending = false;
             var cv = View;
             if (cv == null || updateLock > 0 || syncing > 0 || IsDisposed) return;
             syncing++;
@@ -138,7 +149,9 @@ namespace DevExpress.XtraGrid
                     dc.HeaderText = c.GetCaption();
                     dc.Name = string.IsNullOrEmpty(c.Name) ? c.FieldName : c.Name;
                     dc.ToolTipText = c.ToolTip ?? "";
+                    dc.MinimumWidth = Math.Max(2, Math.Min(c.MinWidth, Math.Max(c.Width, 2)));
                     if (gv == null || !gv.OptionsView.ColumnAutoWidth) dc.Width = Math.Max(c.Width, 5);
+                    else dc.FillWeight = Math.Max(1, c.Width);
                     dc.ReadOnly = !editable || !c.OptionsColumn.AllowEdit || c.OptionsColumn.ReadOnly || (c.UnboundType != DevExpress.Data.UnboundColumnType.Bound && !string.IsNullOrEmpty(c.UnboundExpression));
                     dc.HeaderCell.SortGlyphDirection = c.SortOrder == DevExpress.Data.ColumnSortOrder.Ascending ? SortOrder.Ascending : c.SortOrder == DevExpress.Data.ColumnSortOrder.Descending ? SortOrder.Descending : SortOrder.None;
                     dc.Frozen = c.Fixed == FixedStyle.Left;
@@ -148,6 +161,8 @@ namespace DevExpress.XtraGrid
                 {
                     grid.RowHeadersVisible = gv.OptionsView.ShowIndicator;
                     grid.ColumnHeadersVisible = gv.OptionsView.ShowColumnHeaders;
+                    grid.ColumnHeadersDefaultCellStyle.Font = FontOf(gv.Appearance.HeaderPanel) ?? Font;
+                    if (!gv.Appearance.HeaderPanel.ForeColor.IsEmpty) grid.ColumnHeadersDefaultCellStyle.ForeColor = gv.Appearance.HeaderPanel.ForeColor;
                     grid.AutoSizeColumnsMode = gv.OptionsView.ColumnAutoWidth ? DataGridViewAutoSizeColumnsMode.Fill : DataGridViewAutoSizeColumnsMode.None;
                     if (gv.RowHeight > 0) grid.RowTemplate.Height = gv.RowHeight;
                     footer.Visible = gv.OptionsView.ShowFooter;

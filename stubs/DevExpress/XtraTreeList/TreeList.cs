@@ -180,7 +180,11 @@ namespace DevExpress.XtraTreeList
             else if (nodeData != null) n.values = new[] { nodeData };
             else n.values = new object[0];
             (parentNode?.Nodes ?? Nodes).AddInternal(n);
-            if (updateLock == 0) { ApplyFilter(); RefreshShown(); }
+            if (updateLock == 0)
+            {
+                if (!ReferenceEquals(filter, null) || findText.Length > 0) ApplyFilter();
+                ScheduleRefresh();
+            }
             return n;
         }
         public TreeListNode AppendNode(object nodeData, int parentNodeId) => AppendNode(nodeData, FindNodeByID(parentNodeId));
@@ -379,8 +383,19 @@ namespace DevExpress.XtraTreeList
         // ---- showing ----
         string NodeText(TreeListNode n) => string.Join("  ", Columns.Cast<TreeListColumn>().Where(c => c.Visible).OrderBy(c => c.VisibleIndex).Select(c => GetNodeDisplayText(n, c)));
 
+        bool refreshPending;
+        /// <summary>Shows the nodes once the current burst of changes is over.</summary>
+        void ScheduleRefresh()
+        {
+            if (refreshPending) return;
+            refreshPending = true;
+            if (IsHandleCreated) BeginInvoke((Action)(() => { if (refreshPending) RefreshShown(); }));
+        }
+        protected override void OnHandleCreated(EventArgs e) { base.OnHandleCreated(e); if (refreshPending) RefreshShown(); }
+
         internal void RefreshShown()
         {
+            refreshPending = false;
             if (updateLock > 0 || syncing > 0 || IsDisposed) return;
             syncing++;
             try

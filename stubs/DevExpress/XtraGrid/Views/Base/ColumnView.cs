@@ -108,7 +108,7 @@ namespace DevExpress.XtraGrid.Views.Base
                 props = ListBindingHelper.GetListItemProperties(list);
             // A changed value moves no row unless the rows are filtered or sorted.
             if (e.ListChangedType != ListChangedType.ItemChanged || OrdersRows) dirty = true;
-            if (!IsLocked) GridControl?.SyncView();
+            if (!IsLocked) GridControl?.ScheduleSync();
         }
 
         public override void PopulateColumns()
@@ -136,13 +136,16 @@ namespace DevExpress.XtraGrid.Views.Base
         {
             if (!dirty) return;
             dirty = false;
-            int oldCount = rows.Count;
+            int oldCount = rows.Count, oldFocus = focusedRowHandle;
             rows = BuildRows();
             int idx = focusedListIndex >= 0 ? rows.IndexOf(focusedListIndex) : -1;
             if (idx < 0 && rows.Count > 0) idx = focusedRowHandle >= 0 ? Math.Min(focusedRowHandle, rows.Count - 1) : 0;
+            if (focusedRowHandle == GridControl.NewItemRowHandle) { if (oldCount != rows.Count) RowCountChanged?.Invoke(this, EventArgs.Empty); return; }
             focusedRowHandle = idx >= 0 ? idx : GridControl.InvalidRowHandle;
             focusedListIndex = idx >= 0 ? rows[idx] : -1;
             if (oldCount != rows.Count) RowCountChanged?.Invoke(this, EventArgs.Empty);
+            // Rows coming or going move the focus as the grid shows it.
+            if (oldFocus != focusedRowHandle) FocusedRowChanged?.Invoke(this, new FocusedRowChangedEventArgs(oldFocus, focusedRowHandle));
         }
 
         bool OrdersRows => (ActiveFilterEnabled && !ReferenceEquals(activeFilter, null)) || findFilterText.Trim().Length > 0 || CustomRowFilter != null
@@ -374,7 +377,7 @@ namespace DevExpress.XtraGrid.Views.Base
             }
             modifiedRow = item;
             CellValueChanged?.Invoke(this, new CellValueChangedEventArgs(rowHandle, column, value));
-            GridControl?.SyncView();
+            GridControl?.ScheduleSync();
         }
         public void SetRowCellValue(int rowHandle, string fieldName, object value)
         {
