@@ -47,8 +47,9 @@ namespace DevExpress.XtraGrid
             LevelTree = new GridLevelTree(this);
             HookGrid();
             findBox.TextChanged += (s, e) => (mainView as ColumnView)?.ApplyFindFilter(findBox.Text);
-            MainView = new GridView();
+            MainView = defaultView = new GridView();
         }
+        BaseView defaultView;
 
         public BaseView MainView
         {
@@ -56,6 +57,7 @@ namespace DevExpress.XtraGrid
             set
             {
                 if (value == null || value == mainView) return;
+                if (mainView != null && mainView == defaultView) { ViewCollection.Remove(defaultView); defaultView = null; }
                 mainView = value;
                 if (value.GridControl != this) value.GridControl = this;
                 if (!ViewCollection.Contains(value)) ViewCollection.Add(value);
@@ -71,9 +73,7 @@ namespace DevExpress.XtraGrid
         public DevExpress.XtraEditors.Repository.RepositoryItemCollection RepositoryItems { get; } = new DevExpress.XtraEditors.Repository.RepositoryItemCollection();
         public DevExpress.Utils.ToolTipController ToolTipController { get; set; }
         public DevExpress.LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new DevExpress.LookAndFeel.UserLookAndFeel();
-        public bool UseEmbeddedNavigator { get; set; }
         public bool IsPrinting => false;
-        public bool ShowOnlyPredefinedDetails { get; set; }
 
         public object DataSource
         {
@@ -95,35 +95,46 @@ namespace DevExpress.XtraGrid
         public void EndUpdate() { if (updateLock > 0) updateLock--; SyncView(); }
         public void ForceInitialize() => SyncView();
         public void RefreshDataSource() { (mainView as ColumnView)?.RefreshData(); SyncView(); }
-        public bool ProcessGridKey(KeyEventArgs e) { OnGridKeyDown(grid, e); return e.Handled; }
+        /// <summary>Raised for each key the grid gets, before the grid acts on it.</summary>
+        public event KeyEventHandler ProcessGridKey;
 
         public void ExportToXlsx(string path) => mainView?.ExportToXlsx(path);
-        public void ExportToXls(string path) => mainView?.ExportToXls(path);
-        public void ExportToCsv(string path) => mainView?.ExportToCsv(path);
-        public void ExportToPdf(string path) => mainView?.ExportToPdf(path);
-        public void ExportToHtml(string path) => mainView?.ExportToHtml(path);
+        /// <summary>Export options (of the printing library) only tune the look; the rows written are the same.</summary>
+        public void ExportToXlsx(string path, object options) => mainView?.ExportToXlsx(path);
         public void ShowPrintPreview() => mainView?.ShowPrintPreview();
-        public void ShowRibbonPrintPreview() => mainView?.ShowPrintPreview();
         public void Print() => mainView?.Print();
 
         // ---- showing the main view ----
         ColumnView View => mainView as ColumnView;
         List<GridColumn> shownColumns = new List<GridColumn>();
 
+        bool syncPending;
+        /// <summary>Shows the view's rows once the current burst of data changes is over.</summary>
+        internal void ScheduleSync()
+        {
+            if (syncPending) return;
+            syncPending = true;
+            if (IsHandleCreated) BeginInvoke((Action)(() => { if (syncPending) SyncView(); }));
+        }
+        protected override void OnHandleCreated(EventArgs e) { base.OnHandleCreated(e); SyncView(); }
+
         internal void SyncView()
         {
+            syncPending = false;
             var cv = View;
             if (cv == null || updateLock > 0 || syncing > 0 || IsDisposed) return;
             syncing++;
             try
             {
                 var cols = cv.ShownColumns.ToList();
-                if (!cols.SequenceEqual(shownColumns))
+                bool IsCheck(GridColumn c) => c.ColumnType == typeof(bool) || c.ColumnEdit is DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit;
+                if (!cols.SequenceEqual(shownColumns) || cols.Where((c, i) => IsCheck(c) != grid.Columns[i] is DataGridViewCheckBoxColumn).Any())
                 {
+                    if (inplace != null) CloseInplaceEditor(true);
                     grid.Columns.Clear();
                     foreach (var c in cols)
                     {
-                        DataGridViewColumn dc = c.ColumnType == typeof(bool) || c.ColumnEdit is DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit ? (DataGridViewColumn)new DataGridViewCheckBoxColumn() : new DataGridViewTextBoxColumn();
+                        DataGridViewColumn dc = IsCheck(c) ? (DataGridViewColumn)new DataGridViewCheckBoxColumn() : new DataGridViewTextBoxColumn();
                         dc.Tag = c;
                         dc.SortMode = DataGridViewColumnSortMode.Programmatic;
                         grid.Columns.Add(dc);
@@ -138,7 +149,9 @@ namespace DevExpress.XtraGrid
                     dc.HeaderText = c.GetCaption();
                     dc.Name = string.IsNullOrEmpty(c.Name) ? c.FieldName : c.Name;
                     dc.ToolTipText = c.ToolTip ?? "";
+                    dc.MinimumWidth = Math.Max(2, Math.Min(c.MinWidth, Math.Max(c.Width, 2)));
                     if (gv == null || !gv.OptionsView.ColumnAutoWidth) dc.Width = Math.Max(c.Width, 5);
+                    else dc.FillWeight = Math.Max(1, c.Width);
                     dc.ReadOnly = !editable || !c.OptionsColumn.AllowEdit || c.OptionsColumn.ReadOnly || (c.UnboundType != DevExpress.Data.UnboundColumnType.Bound && !string.IsNullOrEmpty(c.UnboundExpression));
                     dc.HeaderCell.SortGlyphDirection = c.SortOrder == DevExpress.Data.ColumnSortOrder.Ascending ? SortOrder.Ascending : c.SortOrder == DevExpress.Data.ColumnSortOrder.Descending ? SortOrder.Descending : SortOrder.None;
                     dc.Frozen = c.Fixed == FixedStyle.Left;
@@ -148,6 +161,8 @@ namespace DevExpress.XtraGrid
                 {
                     grid.RowHeadersVisible = gv.OptionsView.ShowIndicator;
                     grid.ColumnHeadersVisible = gv.OptionsView.ShowColumnHeaders;
+                    grid.ColumnHeadersDefaultCellStyle.Font = FontOf(gv.Appearance.HeaderPanel) ?? Font;
+                    if (!gv.Appearance.HeaderPanel.ForeColor.IsEmpty) grid.ColumnHeadersDefaultCellStyle.ForeColor = gv.Appearance.HeaderPanel.ForeColor;
                     grid.AutoSizeColumnsMode = gv.OptionsView.ColumnAutoWidth ? DataGridViewAutoSizeColumnsMode.Fill : DataGridViewAutoSizeColumnsMode.None;
                     if (gv.RowHeight > 0) grid.RowTemplate.Height = gv.RowHeight;
                     footer.Visible = gv.OptionsView.ShowFooter;
@@ -285,6 +300,19 @@ namespace DevExpress.XtraGrid
             grid.RowPrePaint += (s, e) => { var cv = View; if (cv != null && e.RowIndex < cv.RowCount) cv.OnRowShown(e.RowIndex); };
             grid.CellPainting += (s, e) =>
             {
+                if (e.ColumnIndex < 0 && e.RowIndex >= 0 && mainView is GridView gi && gi.HasCustomDrawRowIndicator)
+                {
+                    var ia = new RowIndicatorCustomDrawEventArgs(e.Graphics, e.CellBounds, new AppearanceObject(), e.RowIndex < gi.RowCount ? e.RowIndex : NewItemRowHandle);
+                    gi.RaiseCustomDrawRowIndicator(ia);
+                    if (!ia.Handled && !string.IsNullOrEmpty(ia.Info.DisplayText))
+                    {
+                        e.PaintBackground(e.CellBounds, true);
+                        TextRenderer.DrawText(e.Graphics, ia.Info.DisplayText, e.CellStyle.Font, e.CellBounds, e.CellStyle.ForeColor, TextFormatFlags.HorizontalCenter | TextFormatFlags.VerticalCenter);
+                        ia.Handled = true;
+                    }
+                    e.Handled = ia.Handled;
+                    return;
+                }
                 if (!(mainView is GridView gv) || !gv.HasCustomDrawCell || e.RowIndex < 0 || e.RowIndex >= gv.RowCount) return;
                 var c = ColumnAt(e.ColumnIndex);
                 if (c == null) return;
@@ -422,6 +450,8 @@ namespace DevExpress.XtraGrid
 
         void OnGridKeyDown(object sender, KeyEventArgs e)
         {
+            ProcessGridKey?.Invoke(this, e);
+            if (e.Handled) return;
             mainView?.RaiseKeyDown(e);
             if (!e.Handled) OnKeyDown(e);
             var cv = View;
@@ -614,7 +644,6 @@ namespace DevExpress.XtraGrid
     {
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public Padding Margin { get; set; }
-        public string TextStringFormat { get; set; } = "";
         public bool Visible { get; set; } = true;
     }
 }

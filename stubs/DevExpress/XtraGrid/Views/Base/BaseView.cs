@@ -5,7 +5,7 @@ using System.Windows.Forms;
 
 namespace DevExpress.XtraGrid.Views.Base
 {
-    public abstract class BaseView : Component
+    public abstract class BaseView : Component, ISupportInitialize
     {
         GridControl grid;
         int updateLock;
@@ -15,8 +15,6 @@ namespace DevExpress.XtraGrid.Views.Base
         public string Name { get; set; } = "";
         public object Tag { get; set; }
         public BaseView SourceView { get; internal set; }
-        public BaseView ParentView => SourceView;
-        public bool IsDetailView => SourceView != null;
         public virtual bool IsEditing => false;
         public bool IsLoading => false;
         protected bool IsLocked => updateLock > 0;
@@ -47,6 +45,8 @@ namespace DevExpress.XtraGrid.Views.Base
         internal void RaiseGotFocus() => GotFocus?.Invoke(this, EventArgs.Empty);
         internal void RaiseLostFocus() => LostFocus?.Invoke(this, EventArgs.Empty);
 
+        public void BeginInit() => BeginUpdate();
+        public void EndInit() => EndUpdate();
         public virtual void BeginUpdate() { updateLock++; }
         public virtual void EndUpdate() { if (updateLock > 0 && --updateLock == 0) LayoutChanged(); }
         public void BeginDataUpdate() => BeginUpdate();
@@ -60,13 +60,10 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool Focus() { grid?.Focus(); return grid != null; }
 
         public void ExportToXlsx(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Xlsx);
-        public void ExportToXls(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Xlsx);
+        public void ExportToXlsx(string path, object options) => ExportToXlsx(path);
+        public void ExportToCsv(string path, object options) => ExportToCsv(path);
         public void ExportToCsv(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Csv);
-        public void ExportToHtml(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Html);
-        public void ExportToText(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Text);
-        public void ExportToPdf(string path) => DevExpress.Export.GridExporter.Export(this, path, DevExpress.Export.ExportFormat.Text);
         public void ShowPrintPreview() => DevExpress.Export.GridExporter.Preview(this);
-        public void ShowRibbonPrintPreview() => ShowPrintPreview();
         public void Print() => DevExpress.Export.GridExporter.Preview(this);
     }
 }
