@@ -1,0 +1,649 @@
+// Stands in for DevExpress DevExpress.XtraGrid: the grid control. Its main view's rows are shown by a DataGridView inside
+// (virtual mode: cells are read from and written back to the view); mouse, key and menu actions are passed to the view.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.Drawing;
+using System.Linq;
+using System.Windows.Forms;
+using DevExpress.Utils;
+using DevExpress.XtraGrid.Columns;
+using DevExpress.XtraGrid.Views.Base;
+using DevExpress.XtraGrid.Views.Grid;
+using DevExpress.XtraGrid.Views.Grid.ViewInfo;
+
+namespace DevExpress.XtraGrid
+{
+    public class GridControl : UserControl, ISupportInitialize
+    {
+        public const int InvalidRowHandle = int.MinValue;
+        public const int NewItemRowHandle = int.MinValue + 1;
+        public const int AutoFilterRowHandle = int.MinValue + 2;
+
+        readonly DataGridView grid;
+        readonly Label footer;
+        readonly TextBox findBox;
+        BaseView mainView;
+        object dataSource;
+        int updateLock, syncing;
+        bool hasNewItemRow;
+
+        public GridControl()
+        {
+            grid = new DataGridView
+            {
+                Dock = DockStyle.Fill, VirtualMode = true, AllowUserToAddRows = false, AllowUserToDeleteRows = false,
+                AllowUserToOrderColumns = true, SelectionMode = DataGridViewSelectionMode.FullRowSelect, MultiSelect = false,
+                AutoGenerateColumns = false, BackgroundColor = SystemColors.Window, BorderStyle = BorderStyle.None,
+                EditMode = DataGridViewEditMode.EditProgrammatically, ReadOnly = true,
+            };
+            footer = new Label { Dock = DockStyle.Bottom, Height = 22, Visible = false, TextAlign = ContentAlignment.MiddleLeft };
+            findBox = new TextBox { Dock = DockStyle.Top, Visible = false };
+            Controls.Add(grid);
+            Controls.Add(footer);
+            Controls.Add(findBox);
+            ViewCollection = new ViewRepositoryCollection(this);
+            LevelTree = new GridLevelTree(this);
+            HookGrid();
+            findBox.TextChanged += (s, e) => (mainView as ColumnView)?.ApplyFindFilter(findBox.Text);
+            MainView = defaultView = new GridView();
+        }
+        BaseView defaultView;
+
+        public BaseView MainView
+        {
+            get => mainView;
+            set
+            {
+                if (value == null || value == mainView) return;
+                if (mainView != null && mainView == defaultView) { ViewCollection.Remove(defaultView); defaultView = null; }
+                mainView = value;
+                if (value.GridControl != this) value.GridControl = this;
+                if (!ViewCollection.Contains(value)) ViewCollection.Add(value);
+                if (dataSource != null && value is ColumnView cv) cv.SetDataSource(dataSource);
+                SyncView();
+            }
+        }
+        public BaseView DefaultView => mainView;
+        public BaseView FocusedView { get => mainView; set { } }
+        public ViewRepositoryCollection ViewCollection { get; }
+        public GridLevelTree LevelTree { get; }
+        public ControlNavigator EmbeddedNavigator { get; } = new ControlNavigator();
+        public DevExpress.XtraEditors.Repository.RepositoryItemCollection RepositoryItems { get; } = new DevExpress.XtraEditors.Repository.RepositoryItemCollection();
+        public DevExpress.Utils.ToolTipController ToolTipController { get; set; }
+        public DevExpress.LookAndFeel.UserLookAndFeel LookAndFeel { get; } = new DevExpress.LookAndFeel.UserLookAndFeel();
+        public bool IsPrinting => false;
+
+        public object DataSource
+        {
+            get => dataSource ?? (mainView as ColumnView)?.DataSource;
+            set
+            {
+                dataSource = value;
+                (mainView as ColumnView)?.SetDataSource(value);
+                foreach (var v in ViewCollection.OfType<ColumnView>()) if (v != mainView && v.SourceView == null && v.DataSource == null) { }
+                DataSourceChanged?.Invoke(this, EventArgs.Empty);
+            }
+        }
+        public string DataMember { get; set; } = "";
+        public event EventHandler DataSourceChanged;
+
+        public void BeginInit() { updateLock++; }
+        public void EndInit() { if (updateLock > 0) updateLock--; SyncView(); }
+        public void BeginUpdate() { updateLock++; }
+        public void EndUpdate() { if (updateLock > 0) updateLock--; SyncView(); }
+        public void ForceInitialize() => SyncView();
+        public void RefreshDataSource() { (mainView as ColumnView)?.RefreshData(); SyncView(); }
+        /// <summary>Raised for each key the grid gets, before the grid acts on it.</summary>
+        public event KeyEventHandler ProcessGridKey;
+
+        public void ExportToXlsx(string path) => mainView?.ExportToXlsx(path);
+        /// <summary>Export options (of the printing library) only tune the look; the rows written are the same.</summary>
+        public void ExportToXlsx(string path, object options) => mainView?.ExportToXlsx(path);
+        public void ShowPrintPreview() => mainView?.ShowPrintPreview();
+        public void Print() => mainView?.Print();
+
+        // ---- showing the main view ----
+        ColumnView View => mainView as ColumnView;
+        List<GridColumn> shownColumns = new List<GridColumn>();
+
+        bool syncPending;
+        /// <summary>Shows the view's rows once the current burst of data changes is over.</summary>
+        internal void ScheduleSync()
+        {
+            if (syncPending) return;
+            syncPending = true;
+            if (IsHandleCreated) BeginInvoke((Action)(() => { if (syncPending) SyncView(); }));
+        }
+        protected override void OnHandleCreated(EventArgs e) { base.OnHandleCreated(e); SyncView(); }
+
+        internal void SyncView()
+        {
+            syncPending = false;
+            var cv = View;
+            if (cv == null || updateLock > 0 || syncing > 0 || IsDisposed) return;
+            syncing++;
+            try
+            {
+                var cols = cv.ShownColumns.ToList();
+                bool IsCheck(GridColumn c) => c.ColumnType == typeof(bool) || c.ColumnEdit is DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit;
+                if (!cols.SequenceEqual(shownColumns) || cols.Where((c, i) => IsCheck(c) != grid.Columns[i] is DataGridViewCheckBoxColumn).Any())
+                {
+                    if (inplace != null) CloseInplaceEditor(true);
+                    grid.Columns.Clear();
+                    foreach (var c in cols)
+                    {
+                        DataGridViewColumn dc = IsCheck(c) ? (DataGridViewColumn)new DataGridViewCheckBoxColumn() : new DataGridViewTextBoxColumn();
+                        dc.Tag = c;
+                        dc.SortMode = DataGridViewColumnSortMode.Programmatic;
+                        grid.Columns.Add(dc);
+                    }
+                    shownColumns = cols;
+                }
+                var gv = cv as GridView;
+                bool editable = cv.OptionsBehavior.Editable && !cv.OptionsBehavior.ReadOnly;
+                foreach (DataGridViewColumn dc in grid.Columns)
+                {
+                    var c = (GridColumn)dc.Tag;
+                    dc.HeaderText = c.GetCaption();
+                    dc.Name = string.IsNullOrEmpty(c.Name) ? c.FieldName : c.Name;
+                    dc.ToolTipText = c.ToolTip ?? "";
+                    dc.MinimumWidth = Math.Max(2, Math.Min(c.MinWidth, Math.Max(c.Width, 2)));
+                    if (gv == null || !gv.OptionsView.ColumnAutoWidth) dc.Width = Math.Max(c.Width, 5);
+                    else dc.FillWeight = Math.Max(1, c.Width);
+                    dc.ReadOnly = !editable || !c.OptionsColumn.AllowEdit || c.OptionsColumn.ReadOnly || (c.UnboundType != DevExpress.Data.UnboundColumnType.Bound && !string.IsNullOrEmpty(c.UnboundExpression));
+                    dc.HeaderCell.SortGlyphDirection = c.SortOrder == DevExpress.Data.ColumnSortOrder.Ascending ? SortOrder.Ascending : c.SortOrder == DevExpress.Data.ColumnSortOrder.Descending ? SortOrder.Descending : SortOrder.None;
+                    dc.Frozen = c.Fixed == FixedStyle.Left;
+                }
+                grid.MultiSelect = cv.OptionsSelection.MultiSelect;
+                if (gv != null)
+                {
+                    grid.RowHeadersVisible = gv.OptionsView.ShowIndicator;
+                    grid.ColumnHeadersVisible = gv.OptionsView.ShowColumnHeaders;
+                    grid.ColumnHeadersDefaultCellStyle.Font = FontOf(gv.Appearance.HeaderPanel) ?? Font;
+                    if (!gv.Appearance.HeaderPanel.ForeColor.IsEmpty) grid.ColumnHeadersDefaultCellStyle.ForeColor = gv.Appearance.HeaderPanel.ForeColor;
+                    grid.AutoSizeColumnsMode = gv.OptionsView.ColumnAutoWidth ? DataGridViewAutoSizeColumnsMode.Fill : DataGridViewAutoSizeColumnsMode.None;
+                    if (gv.RowHeight > 0) grid.RowTemplate.Height = gv.RowHeight;
+                    footer.Visible = gv.OptionsView.ShowFooter;
+                    if (footer.Visible) footer.Text = string.Join("   ", cv.Columns.Cast<GridColumn>().SelectMany(c => c.Summary.Cast<GridSummaryItem>()
+                        .Where(s => s.SummaryType != DevExpress.Data.SummaryItemType.None).Select(s => c.GetCaption() + ": " + s.GetDisplayText(s.SummaryValue))));
+                }
+                findBox.Visible = cv.OptionsFind.AlwaysVisible || (gv?.IsFindPanelVisible ?? false);
+                bool allowAdd = gv != null && gv.OptionsView.NewItemRowPosition != NewItemRowPosition.None && editable && cv.OptionsBehavior.AllowAddRows;
+                hasNewItemRow = allowAdd;
+                int count = cv.RowCount + (allowAdd ? 1 : 0);
+                if (grid.RowCount != count)
+                {
+                    if (inplace != null && editRow >= count) CloseInplaceEditor(false);
+                    try { grid.RowCount = count; }
+                    catch (InvalidOperationException) { grid.CurrentCell = null; grid.RowCount = count; }
+                }
+                grid.Invalidate();
+            }
+            finally { syncing--; }
+            SyncFocus();
+        }
+
+        internal void SyncFocus()
+        {
+            var cv = View;
+            if (cv == null || syncing > 0 || grid.Columns.Count == 0) return;
+            int row = cv.FocusedRowHandle;
+            if (row == NewItemRowHandle) row = NewItemRowIndex;
+            syncing++;
+            try
+            {
+                if (row < 0 || row >= grid.RowCount) return;
+                int colIndex = Math.Max(0, shownColumns.IndexOf(cv.FocusedColumn));
+                var cell = grid.Rows[row].Cells[colIndex];
+                if (grid.CurrentCell != cell && cell.Visible) grid.CurrentCell = cell;
+            }
+            catch (InvalidOperationException) { }
+            finally { syncing--; }
+        }
+
+        internal void SyncSelection()
+        {
+            var cv = View;
+            if (cv == null || syncing > 0 || !cv.OptionsSelection.MultiSelect) return;
+            syncing++;
+            try
+            {
+                var sel = new HashSet<int>(cv.GetSelectedRows());
+                for (int i = 0; i < grid.RowCount; i++) grid.Rows[i].Selected = sel.Contains(i);
+            }
+            finally { syncing--; }
+        }
+
+        internal void MakeRowVisible(int rowHandle)
+        {
+            if (rowHandle >= 0 && rowHandle < grid.RowCount && grid.Rows[rowHandle].Displayed == false)
+                try { grid.FirstDisplayedScrollingRowIndex = rowHandle; } catch (InvalidOperationException) { }
+        }
+        internal int MeasureColumn(GridColumn c)
+        {
+            int i = shownColumns.IndexOf(c);
+            return i < 0 ? 0 : grid.Columns[i].GetPreferredWidth(DataGridViewAutoSizeColumnMode.AllCells, true);
+        }
+        internal Rectangle GetColumnBounds(GridColumn c)
+        {
+            int i = shownColumns.IndexOf(c);
+            return i < 0 ? Rectangle.Empty : grid.GetColumnDisplayRectangle(i, false);
+        }
+
+        public event KeyEventHandler EditorKeyDown;
+
+        internal int FirstShownRow
+        {
+            get => Math.Max(0, grid.FirstDisplayedScrollingRowIndex);
+            set { if (value >= 0 && value < grid.RowCount) try { grid.FirstDisplayedScrollingRowIndex = value; } catch (InvalidOperationException) { } }
+        }
+        internal int NewItemRowIndex => hasNewItemRow ? View?.RowCount ?? -1 : -1;
+        internal int ColumnHeaderHeight => grid.ColumnHeadersVisible ? grid.ColumnHeadersHeight : 0;
+        internal Rectangle GetRowsArea()
+        {
+            var r = grid.DisplayRectangle;
+            int top = ColumnHeaderHeight;
+            return new Rectangle(r.Left, r.Top + top, r.Width, Math.Max(0, r.Height - top));
+        }
+        internal List<GridRowInfo> GetRowsInfo()
+        {
+            var result = new List<GridRowInfo>();
+            int count = View?.RowCount ?? 0;
+            int first = Math.Max(0, grid.FirstDisplayedScrollingRowIndex);
+            for (int i = first; i < grid.RowCount; i++)
+            {
+                var b = grid.GetRowDisplayRectangle(i, false);
+                if (b.IsEmpty) break;
+                var ind = grid.RowHeadersVisible ? new Rectangle(b.Left, b.Top, grid.RowHeadersWidth, b.Height) : Rectangle.Empty;
+                result.Add(new GridRowInfo(i < count ? i : NewItemRowHandle, i, b, ind));
+            }
+            return result;
+        }
+
+        internal GridHitInfo CalcHitInfo(Point p)
+        {
+            var h = grid.HitTest(p.X, p.Y);
+            GridColumn col = h.ColumnIndex >= 0 && h.ColumnIndex < shownColumns.Count ? shownColumns[h.ColumnIndex] : null;
+            switch (h.Type)
+            {
+                case DataGridViewHitTestType.Cell: return new GridHitInfo(GridHitTest.RowCell, h.RowIndex, col, p);
+                case DataGridViewHitTestType.RowHeader: return new GridHitInfo(GridHitTest.RowIndicator, h.RowIndex, null, p);
+                case DataGridViewHitTestType.ColumnHeader: return new GridHitInfo(GridHitTest.Column, InvalidRowHandle, col, p);
+                case DataGridViewHitTestType.TopLeftHeader: return new GridHitInfo(GridHitTest.ColumnPanel, InvalidRowHandle, null, p);
+                case DataGridViewHitTestType.HorizontalScrollBar: return new GridHitInfo(GridHitTest.HScrollBar, InvalidRowHandle, null, p);
+                case DataGridViewHitTestType.VerticalScrollBar: return new GridHitInfo(GridHitTest.VScrollBar, InvalidRowHandle, null, p);
+            }
+            return new GridHitInfo(GridHitTest.EmptyRow, InvalidRowHandle, null, p);
+        }
+
+        GridColumn ColumnAt(int index) => index >= 0 && index < shownColumns.Count ? shownColumns[index] : null;
+
+        void HookGrid()
+        {
+            grid.CellValueNeeded += (s, e) =>
+            {
+                var cv = View; var c = ColumnAt(e.ColumnIndex);
+                if (cv == null || c == null) return;
+                if (e.RowIndex >= cv.RowCount) { if (e.ColumnIndex == 0 && cv is GridView g0) e.Value = g0.NewItemRowText; return; }
+                e.Value = grid.Columns[e.ColumnIndex] is DataGridViewCheckBoxColumn ? cv.GetRowCellValue(e.RowIndex, c) is true : (object)cv.GetRowCellDisplayText(e.RowIndex, c);
+            };
+
+            grid.RowValidating += (s, e) =>
+            {
+                var cv = View;
+                if (cv == null || syncing > 0 || e.RowIndex != cv.FocusedRowHandle || !cv.FocusedRowModified) return;
+                if (!cv.UpdateCurrentRow()) e.Cancel = true;
+            };
+            grid.CancelRowEdit += (s, e) => View?.CancelUpdateCurrentRow();
+            grid.RowPrePaint += (s, e) => { var cv = View; if (cv != null && e.RowIndex < cv.RowCount) cv.OnRowShown(e.RowIndex); };
+            grid.CellPainting += (s, e) =>
+            {
+                if (e.ColumnIndex < 0 && e.RowIndex >= 0 && mainView is GridView gi && gi.HasCustomDrawRowIndicator)
+                {
+                    var ia = new RowIndicatorCustomDrawEventArgs(e.Graphics, e.CellBounds, new AppearanceObject(), e.RowIndex < gi.RowCount ? e.RowIndex : NewItemRowHandle);
+                    gi.RaiseCustomDrawRowIndicator(ia);
+                    if (!ia.Handled && !string.IsNullOrEmpty(ia.Info.DisplayText))
+                    {
+                        e.PaintBackground(e.CellBounds, true);
+                        TextRenderer.DrawText(e.Graphics, ia.Info.DisplayText, e.CellStyle.Font, e.CellBounds, e.CellStyle.ForeColor, TextFormatFlags.HorizontalCenter | TextFormatFlags.VerticalCenter);
+                        ia.Handled = true;
+                    }
+                    e.Handled = ia.Handled;
+                    return;
+                }
+                if (!(mainView is GridView gv) || !gv.HasCustomDrawCell || e.RowIndex < 0 || e.RowIndex >= gv.RowCount) return;
+                var c = ColumnAt(e.ColumnIndex);
+                if (c == null) return;
+                var a = new AppearanceObject { ForeColor = e.CellStyle.ForeColor, BackColor = e.CellStyle.BackColor, Font = e.CellStyle.Font };
+                var args = new DevExpress.XtraGrid.Views.Base.RowCellCustomDrawEventArgs(e.Graphics, e.CellBounds, a, e.RowIndex, c, gv.GetRowCellValue(e.RowIndex, c), Convert.ToString(e.FormattedValue));
+                gv.RaiseCustomDrawCell(args);
+                e.Handled = args.Handled;
+            };
+            grid.CellClick += (s, e) => { if (e.RowIndex >= 0) View?.OnRowClicked(e.RowIndex, new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0), false); };
+            grid.CellDoubleClick += (s, e) => { if (e.RowIndex >= 0) View?.OnRowClicked(e.RowIndex, new MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0), true); };
+            grid.CellFormatting += (s, e) =>
+            {
+                var gv = mainView as GridView; var c = ColumnAt(e.ColumnIndex);
+                if (gv == null || c == null || e.RowIndex < 0) return;
+                var a = new AppearanceObject();
+                a.Assign(gv.Appearance.Row);
+                if (gv.OptionsView.EnableAppearanceEvenRow && e.RowIndex % 2 == 1) Merge(a, gv.Appearance.EvenRow);
+                if (gv.OptionsView.EnableAppearanceOddRow && e.RowIndex % 2 == 0) Merge(a, gv.Appearance.OddRow);
+                Merge(a, c.AppearanceCell);
+                if (gv.HasStyleHandlers)
+                {
+                    gv.RaiseRowStyle(new RowStyleEventArgs(e.RowIndex, a));
+                    gv.RaiseRowCellStyle(new RowCellStyleEventArgs(e.RowIndex, c, a, gv.GetRowCellValue(e.RowIndex, c)));
+                }
+                if (!a.BackColor.IsEmpty) e.CellStyle.BackColor = a.BackColor;
+                if (!a.ForeColor.IsEmpty) e.CellStyle.ForeColor = a.ForeColor;
+                Font f = FontOf(a);
+                if (f != null) e.CellStyle.Font = f;
+                if (a.TextOptions.HAlignment != HorzAlignment.Default)
+                    e.CellStyle.Alignment = a.TextOptions.HAlignment == HorzAlignment.Near ? DataGridViewContentAlignment.MiddleLeft : a.TextOptions.HAlignment == HorzAlignment.Center ? DataGridViewContentAlignment.MiddleCenter : DataGridViewContentAlignment.MiddleRight;
+            };
+            grid.CurrentCellChanged += (s, e) =>
+            {
+                if (syncing > 0 || grid.CurrentCell == null) return;
+                syncing++;
+                try
+                {
+                    if (inplace != null && (grid.CurrentCell.RowIndex != editRow || ColumnAt(grid.CurrentCell.ColumnIndex) != editCol)) CloseInplaceEditor(true);
+                    int r = grid.CurrentCell.RowIndex;
+                    View?.OnGridFocus(hasNewItemRow && r == View.RowCount ? NewItemRowHandle : r, ColumnAt(grid.CurrentCell.ColumnIndex));
+                }
+                finally { syncing--; }
+            };
+            grid.SelectionChanged += (s, e) =>
+            {
+                var cv = View;
+                if (syncing > 0 || cv == null || !cv.OptionsSelection.MultiSelect) return;
+                syncing++;
+                try { cv.SetSelection(grid.SelectedRows.Cast<DataGridViewRow>().Select(r => r.Index).Concat(grid.SelectedCells.Cast<DataGridViewCell>().Select(x => x.RowIndex)).Distinct()); }
+                finally { syncing--; }
+            };
+            grid.CellMouseDown += (s, e) =>
+            {
+                clickOnCurrent = grid.CurrentCell != null && grid.CurrentCell.RowIndex == e.RowIndex && grid.CurrentCell.ColumnIndex == e.ColumnIndex;
+                var mode = View?.OptionsBehavior.EditorShowMode ?? EditorShowMode.Default;
+                if (e.Button == MouseButtons.Left && e.RowIndex >= 0 && (mode == EditorShowMode.MouseDown || mode == EditorShowMode.MouseDownFocused && clickOnCurrent))
+                    BeginInvoke((Action)(() => ShowInplaceEditor(e.RowIndex, ColumnAt(e.ColumnIndex), null)));
+            };
+            grid.CellClick += (s, e) =>
+            {
+                var c = ColumnAt(e.ColumnIndex);
+                if (e.RowIndex < 0 || c == null) return;
+                if (grid.Columns[e.ColumnIndex] is DataGridViewCheckBoxColumn) { ToggleCheck(e.RowIndex, c); return; }
+                var mode = View?.OptionsBehavior.EditorShowMode ?? EditorShowMode.Default;
+                if (clickOnCurrent && (mode == EditorShowMode.Default || mode == EditorShowMode.Click || mode == EditorShowMode.MouseUp)) ShowInplaceEditor(e.RowIndex, c, null);
+            };
+            grid.DataError += (s, e) => e.ThrowException = false;
+            grid.ColumnHeaderMouseClick += (s, e) =>
+            {
+                var c = ColumnAt(e.ColumnIndex);
+                if (e.Button != MouseButtons.Left || c == null || !c.OptionsColumn.AllowSort || (mainView is GridView g && !g.OptionsCustomization.AllowSort)) return;
+                var cv = View;
+                cv.BeginUpdate();
+                var next = c.SortOrder == DevExpress.Data.ColumnSortOrder.Ascending ? DevExpress.Data.ColumnSortOrder.Descending : DevExpress.Data.ColumnSortOrder.Ascending;
+                if ((ModifierKeys & Keys.Shift) == 0) foreach (GridColumn o in cv.Columns) if (o != c && o.GroupIndex < 0) o.SortOrder = DevExpress.Data.ColumnSortOrder.None;
+                c.SortOrder = next;
+                cv.EndUpdate();
+                (mainView as GridView)?.RaiseEndSorting();
+            };
+            grid.ColumnWidthChanged += (s, e) =>
+            {
+                var c = ColumnAt(e.Column.Index);
+                if (syncing > 0 || c == null || grid.AutoSizeColumnsMode == DataGridViewAutoSizeColumnsMode.Fill) return;
+                syncing++;
+                try { c.Width = e.Column.Width; (mainView as GridView)?.RaiseColumnWidthChanged(); } finally { syncing--; }
+            };
+            grid.ColumnDisplayIndexChanged += (s, e) =>
+            {
+                var c = e.Column.Tag as GridColumn;
+                if (syncing > 0 || c == null) return;
+                syncing++;
+                try { c.VisibleIndex = e.Column.DisplayIndex; (mainView as GridView)?.RaiseColumnPositionChanged(c); } finally { syncing--; }
+            };
+            grid.CellMouseClick += (s, e) =>
+            {
+                if (!(mainView is GridView gv) || e.RowIndex < 0) return;
+                var me = new MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta);
+                var hit = CalcHitInfo(grid.PointToClient(Cursor.Position));
+                var c = ColumnAt(e.ColumnIndex);
+                if (c != null) gv.RaiseRowCellClick(new RowCellClickEventArgs(me, e.RowIndex, c, gv.GetRowCellValue(e.RowIndex, c), hit));
+                gv.RaiseRowClick(new RowClickEventArgs(me, e.RowIndex, hit));
+            };
+            grid.MouseDown += (s, e) =>
+            {
+                mainView?.RaiseMouseDown(e);
+                OnMouseDown(e);
+                if (e.Button == MouseButtons.Right) ShowViewMenu(e.Location);
+            };
+            grid.MouseWheel += (s, e) => { mainView?.RaiseMouseWheel(e); OnMouseWheel(e); };
+            grid.Scroll += (s, e) => { if (e.ScrollOrientation == ScrollOrientation.VerticalScroll) (mainView as GridView)?.RaiseTopRowChanged(grid.FirstDisplayedScrollingRowIndex); };
+            grid.CellErrorTextNeeded += (s, e) => { if (mainView is GridView gv && e.RowIndex >= 0) e.ErrorText = gv.GetCellError(e.RowIndex, ColumnAt(e.ColumnIndex)); };
+            grid.Paint += (s, e) =>
+            {
+                if (!(mainView is GridView gv) || !gv.HasEmptyForeground || gv.RowCount > 0) return;
+                gv.RaiseCustomDrawEmptyForeground(new DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs(e.Graphics, GetRowsArea(), new AppearanceObject()));
+            };
+            grid.MouseUp += (s, e) => { mainView?.RaiseMouseUp(e); OnMouseUp(e); };
+            grid.MouseMove += (s, e) => { mainView?.RaiseMouseMove(e); OnMouseMove(e); };
+            grid.Click += (s, e) => { mainView?.RaiseClick(); OnClick(e); };
+            grid.DoubleClick += (s, e) => { mainView?.RaiseDoubleClick(); OnDoubleClick(e); };
+            grid.MouseDoubleClick += (s, e) => OnMouseDoubleClick(e);
+            grid.KeyDown += OnGridKeyDown;
+            grid.KeyUp += (s, e) => { mainView?.RaiseKeyUp(e); if (!e.Handled) OnKeyUp(e); };
+            grid.KeyPress += (s, e) =>
+            {
+                mainView?.RaiseKeyPress(e);
+                if (!e.Handled) OnKeyPress(e);
+                if (!e.Handled && inplace == null && !char.IsControl(e.KeyChar) && grid.CurrentCell != null)
+                    e.Handled = ShowInplaceEditor(grid.CurrentCell.RowIndex, ColumnAt(grid.CurrentCell.ColumnIndex), e.KeyChar);
+            };
+            grid.Scroll += (s, e) => CloseInplaceEditor(true);
+            grid.GotFocus += (s, e) => mainView?.RaiseGotFocus();
+            grid.LostFocus += (s, e) => mainView?.RaiseLostFocus();
+        }
+
+        void OnGridKeyDown(object sender, KeyEventArgs e)
+        {
+            ProcessGridKey?.Invoke(this, e);
+            if (e.Handled) return;
+            mainView?.RaiseKeyDown(e);
+            if (!e.Handled) OnKeyDown(e);
+            var cv = View;
+            if (e.Handled || cv == null) return;
+            if (e.KeyCode == Keys.Delete && e.Control && cv.OptionsBehavior.AllowDeleteRows && cv.OptionsBehavior.Editable && !cv.OptionsBehavior.ReadOnly)
+            { cv.DeleteRow(cv.FocusedRowHandle); e.Handled = true; }
+            else if (e.KeyCode == Keys.F2 && grid.CurrentCell != null)
+                e.Handled = ShowInplaceEditor(grid.CurrentCell.RowIndex, ColumnAt(grid.CurrentCell.ColumnIndex), null);
+            else if (e.KeyCode == Keys.Escape && cv.FocusedRowModified)
+            { cv.CancelUpdateCurrentRow(); e.Handled = true; }
+        }
+
+        // ---- in-place editors: the column's repository item makes an editor laid over the cell ----
+        DevExpress.XtraEditors.BaseEdit inplace;
+        int editRow = -1;
+        GridColumn editCol;
+        object editOldValue;
+        bool closingEditor, clickOnCurrent;
+
+        internal DevExpress.XtraEditors.BaseEdit InplaceEditor => inplace;
+
+        bool CanEdit(ColumnView cv, GridColumn c) =>
+            cv.OptionsBehavior.Editable && !cv.OptionsBehavior.ReadOnly && c.OptionsColumn.AllowEdit && !c.OptionsColumn.ReadOnly
+            && (c.UnboundType == DevExpress.Data.UnboundColumnType.Bound || string.IsNullOrEmpty(c.UnboundExpression));
+
+        void ToggleCheck(int row, GridColumn c)
+        {
+            var cv = View;
+            if (cv == null || !CanEdit(cv, c) || !cv.RaiseShowingEditor()) return;
+            if (row >= cv.RowCount) cv.AddNewRow();
+            int h = Math.Min(row, cv.RowCount - 1);
+            cv.SetRowCellValue(h, c, !(cv.GetRowCellValue(h, c) is true));
+        }
+
+        internal bool ShowInplaceEditor(int row, GridColumn c, char? firstChar)
+        {
+            var cv = View;
+            if (cv == null || c == null || inplace != null || row < 0 || IsDisposed) return false;
+            if (row == NewItemRowHandle) row = NewItemRowIndex;
+            if (row >= cv.RowCount && !(hasNewItemRow && row == cv.RowCount)) return false;
+            if (!CanEdit(cv, c) || !cv.RaiseShowingEditor()) return false;
+            if (row == cv.RowCount) { cv.AddNewRow(); row = cv.FocusedRowHandle; if (row < 0) return false; }
+            var item = c.ColumnEdit;
+            if (cv is GridView gv) item = gv.RaiseCustomRowCellEditForEditing(row, c, item);
+            var editor = item != null ? item.CreateEditor() : new DevExpress.XtraEditors.TextEdit();
+            int colIndex = shownColumns.IndexOf(c);
+            if (colIndex < 0) return false;
+            MakeRowVisible(row);
+            var rect = grid.GetCellDisplayRectangle(colIndex, row, false);
+            if (rect.IsEmpty) return false;
+            editOldValue = cv.GetRowCellValue(row, c);
+            editor.Bounds = rect;
+            editor.EditValue = editOldValue is DBNull ? null : editOldValue;
+            inplace = editor; editRow = row; editCol = c;
+            grid.Controls.Add(editor);
+            editor.KeyDown += OnInplaceKeyDown;
+            editor.Leave += (s, e) => CloseInplaceEditor(true);
+            editor.Focus();
+            if (firstChar.HasValue && editor.Controls.Count > 0 && editor.Controls[0] is TextBoxBase tb) { tb.Text = firstChar.Value.ToString(); tb.SelectionStart = tb.Text.Length; }
+            else if (firstChar.HasValue) editor.Text = firstChar.Value.ToString();
+            cv.editing = true;
+            cv.RaiseShownEditor();
+            return true;
+        }
+
+        /// <summary>Writes the editor's value into the cell (after the view's validation); false when validation refuses it.</summary>
+        internal bool PostInplaceEditor()
+        {
+            var cv = View;
+            if (inplace == null || cv == null) return true;
+            object v = inplace.EditValue;
+            if (mainView is GridView gv)
+            {
+                var args = new DevExpress.XtraEditors.Controls.BaseContainerValidateEditorEventArgs(v);
+                if (!gv.RaiseValidatingEditor(args)) return false;
+                v = args.Value;
+            }
+            if (!Equals(v ?? DBNull.Value, editOldValue ?? DBNull.Value)) cv.SetRowCellValue(editRow, editCol, ConvertTo(v, editCol.ColumnType));
+            editOldValue = v;
+            return true;
+        }
+
+        internal bool CloseInplaceEditor(bool post)
+        {
+            if (inplace == null || closingEditor) return true;
+            closingEditor = true;
+            try
+            {
+                if (post && !PostInplaceEditor()) return false;
+                var ed = inplace;
+                inplace = null; editRow = -1; editCol = null;
+                grid.Controls.Remove(ed);
+                ed.Dispose();
+                var cv = View;
+                if (cv != null) cv.RaiseHiddenEditor();
+                if (!IsDisposed) grid.Focus();
+                return true;
+            }
+            finally { closingEditor = false; }
+        }
+
+        void OnInplaceKeyDown(object sender, KeyEventArgs e)
+        {
+            EditorKeyDown?.Invoke(this, e);
+            if (e.Handled) return;
+            if (e.KeyCode == Keys.Escape) { CloseInplaceEditor(false); e.Handled = true; }
+            else if (e.KeyCode == Keys.Enter || e.KeyCode == Keys.Tab)
+            {
+                int row = editRow, col = shownColumns.IndexOf(editCol);
+                if (!CloseInplaceEditor(true)) return;
+                e.Handled = true; e.SuppressKeyPress = true;
+                bool next = e.KeyCode == Keys.Tab || (mainView as GridView)?.OptionsNavigation.EnterMoveNextColumn == true;
+                if (next && row >= 0 && row < grid.RowCount)
+                {
+                    if (col + 1 < grid.Columns.Count) grid.CurrentCell = grid.Rows[row].Cells[col + 1];
+                    else if (row + 1 < grid.RowCount) grid.CurrentCell = grid.Rows[row + 1].Cells[0];
+                }
+            }
+        }
+
+        void ShowViewMenu(Point location)
+        {
+            if (!(mainView is GridView gv)) return;
+            var hit = CalcHitInfo(location);
+            if (hit.InRow && hit.RowHandle >= 0) gv.FocusedRowHandle = hit.RowHandle;
+            var type = hit.InRow ? GridMenuType.Row : hit.InColumnPanel ? GridMenuType.Column : GridMenuType.User;
+            var menu = new DevExpress.XtraGrid.Menu.GridViewMenu(gv) { MenuType = type };
+            var e = new PopupMenuShowingEventArgs(type, menu, hit, location);
+            gv.RaisePopupMenuShowing(e);
+            if (e.Allow && e.Menu != null && e.Menu.Items.Count > 0) e.Menu.ShowPopup(grid, location);
+        }
+
+        /// <summary>The appearance's own font, or null when it keeps the default one.</summary>
+        internal static Font FontOf(AppearanceObject a) => a.Font != null && (a.Options.UseFont || !a.Font.Equals(DefaultFont)) ? a.Font : null;
+
+        static void Merge(AppearanceObject target, AppearanceObject source)
+        {
+            if (!source.BackColor.IsEmpty) target.BackColor = source.BackColor;
+            if (!source.ForeColor.IsEmpty) target.ForeColor = source.ForeColor;
+            if (FontOf(source) != null) target.Font = source.Font;
+            if (source.TextOptions.HAlignment != HorzAlignment.Default) target.TextOptions.HAlignment = source.TextOptions.HAlignment;
+        }
+
+        static object ConvertTo(object value, Type type)
+        {
+            if (value == null || value is DBNull) return DBNull.Value;
+            if (type == null || type == typeof(object) || type.IsInstanceOfType(value)) return value;
+            if (value is string s && s.Length == 0) return DBNull.Value;
+            try { return Convert.ChangeType(value, type); } catch (Exception) { return value; }
+        }
+    }
+
+    /// <summary>The views a grid control owns.</summary>
+    public class ViewRepositoryCollection : CollectionBase, IEnumerable<BaseView>
+    {
+        readonly GridControl owner;
+        internal ViewRepositoryCollection(GridControl owner) { this.owner = owner; }
+        public BaseView this[int index] => (BaseView)InnerList[index];
+        public void Add(BaseView view) { if (InnerList.Contains(view)) return; InnerList.Add(view); if (view.GridControl != owner) view.GridControl = owner; }
+        public void AddRange(BaseView[] views) { foreach (var v in views) Add(v); }
+        public bool Contains(BaseView view) => InnerList.Contains(view);
+        public void Remove(BaseView view) => InnerList.Remove(view);
+        IEnumerator<BaseView> IEnumerable<BaseView>.GetEnumerator() { foreach (BaseView v in InnerList) yield return v; }
+    }
+
+    /// <summary>The tree of detail levels (relation name to view).</summary>
+    public class GridLevelTree : GridLevelNode
+    {
+        internal GridLevelTree(GridControl grid) { }
+    }
+
+    public class GridLevelNode
+    {
+        public GridLevelNode() { Nodes = new GridLevelNodeCollection(); }
+        public string RelationName { get; set; } = "";
+        public BaseView LevelTemplate { get; set; }
+        public GridLevelNodeCollection Nodes { get; }
+    }
+
+    public class GridLevelNodeCollection : CollectionBase
+    {
+        public GridLevelNode this[int index] => (GridLevelNode)InnerList[index];
+        public GridLevelNode Add(string relationName, BaseView template) { var n = new GridLevelNode { RelationName = relationName, LevelTemplate = template }; InnerList.Add(n); return n; }
+        public void Add(GridLevelNode node) => InnerList.Add(node);
+        public void AddRange(GridLevelNode[] nodes) { foreach (var n in nodes) Add(n); }
+    }
+
+    /// <summary>The grid's record navigator: kept settings only.</summary>
+    public class ControlNavigator
+    {
+        public AppearanceObject Appearance { get; } = new AppearanceObject();
+        public Padding Margin { get; set; }
+        public bool Visible { get; set; } = true;
+    }
+}

@@ -1,0 +1,17 @@
+// Stands in for DevExpress DevExpress.XtraEditors (borrowed by the grid stand-in until the editors stand-in provides these; delete on merge).
+namespace DevExpress.XtraEditors.Controls
+{
+    public enum CheckBoxStyle { Default, Standard, Radio, Custom, SvgCheckBox1, SvgToggle1 }
+}
+
+namespace DevExpress.XtraEditors.DXErrorProvider
+{
+    public enum ErrorType { None, Default, Information, Warning, Critical, User1, User2, User3, User4, User5, User6, User7, User8, User9 }
+}
+
+namespace DevExpress.XtraEditors
+{
+    public enum TileItemBorderVisibility { Auto, Always, Never }
+    public enum TileControlScrollMode { Default, ScrollBar, ScrollButtons, None, Touch }
+}
+
