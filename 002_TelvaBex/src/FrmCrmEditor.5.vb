@@ -1,11 +1,6 @@
 Partial Public Class FrmCrmEditor
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Friend WithEvents BtnNewDeal As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents BtnNewCase As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents BtnClose As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents StatusLabel As DevExpress.XtraEditors.LabelControl
-
     Private Sub ArrangeFieldsPhone()
         ArrangeFields(FieldsPanel)
     End Sub

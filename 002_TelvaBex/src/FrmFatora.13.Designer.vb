@@ -10,7 +10,6 @@ Partial Class FrmFatora
     Friend WithEvents BtnSetSarSarf As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents BtnShowEsalList As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents ItemName As DevExpress.XtraEditors.ButtonEdit
-    Friend WithEvents colItemCurrID As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents BarGridEdit As DevExpress.XtraBars.BarButtonItem
     Friend WithEvents GroupControl14 As DevExpress.XtraEditors.GroupControl
     Friend WithEvents GroupControl13 As DevExpress.XtraEditors.GroupControl

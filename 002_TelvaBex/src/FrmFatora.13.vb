@@ -28,30 +28,4 @@ Partial Class FrmFatora
     Private Shared Function LoadSvg(ByVal resources As System.ComponentModel.ComponentResourceManager, ByVal key As String) As DevExpress.Utils.Svg.SvgImage
         Return DevExpress.Utils.Svg.SvgImage.FromStream(New System.IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(resources.GetString(key))))
     End Function
-
-    Friend WithEvents OrderWorkflowLayout As TableLayoutPanel
-
-    Friend WithEvents EntryBar As FlowLayoutPanel
-    Friend WithEvents EntryRowHost As DevExpress.XtraEditors.PanelControl
-    Friend WithEvents CellUnit As DevExpress.XtraEditors.PanelControl
-    Friend WithEvents CellQty As DevExpress.XtraEditors.PanelControl
-    Friend WithEvents CellAdd As DevExpress.XtraEditors.PanelControl
-    Friend WithEvents LblDimHeight As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents LblDimWidth As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents LblDimLength As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents BarEntryNewBarcodeItem As DevExpress.XtraBars.BarButtonItem
-    Friend WithEvents PopupMenuEntryRow As DevExpress.XtraBars.PopupMenu
-    Friend WithEvents PanelSidePanelRail As DevExpress.XtraEditors.PanelControl
-    Friend WithEvents EntryTipLabel As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents BtnEntryTipClose As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents OrderWfBillBadge As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents OrderWfStateBadge As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents BtnOrderWfCreateFulfil As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents BtnOrderWfWorkOrder As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents BtnOrderWfProduceList As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents BtnOrderWfCreateOrder As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents BtnOrderWfQuotes As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents BtnOrderWfBillList As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents BtnOrderWfOrdersList As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents BtnOrderWfReopen As DevExpress.XtraEditors.SimpleButton
 End Class

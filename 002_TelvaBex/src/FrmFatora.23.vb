@@ -56,8 +56,6 @@ Partial Public Class FrmFatora
         Return PrepareShiftForSave()
     End Function
 
-    Public Property FormType_Number
-    Public Property DocumentType_Sheet
     Public Property FormTypeMardod_Number
     Public Property TblFatoraNo
     Public Property TempTreeParentID

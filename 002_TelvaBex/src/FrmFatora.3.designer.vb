@@ -2,8 +2,6 @@ Partial Class FrmFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
     Friend WithEvents colIDNumber As DevExpress.XtraGrid.Columns.GridColumn
-    Friend WithEvents colOrderWfBilled As DevExpress.XtraGrid.Columns.GridColumn
-    Friend WithEvents colEntrySave As DevExpress.XtraGrid.Columns.GridColumn
 
 
     Friend WithEvents colUnitID As DevExpress.XtraGrid.Columns.GridColumn

@@ -22,8 +22,6 @@ Imports System.Windows.Forms
 Partial Public Class FrmFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Private Const WM_SETREDRAW As Integer = &HB
-
     Private Sub FatoraID_Click(sender As Object, e As EventArgs) Handles FatoraID.Click
         ' On restaurant sheets a single click already opens the number prompt.
         If Sheet_Fatora_Resturant = 1 Then

@@ -9,8 +9,6 @@ Imports System.Windows.Forms.VisualStyles.VisualStyleElement
 Partial Public Class FrmFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property DocumentType_Sheet
-
     Private Sub BtnPrintShippingData_Click(sender As Object, e As EventArgs) Handles BtnPrintShippingData.Click
 
         Try

@@ -4,7 +4,6 @@ Imports DevExpress.XtraReports.UI
 Partial Public Class FrmFatora
 
     Inherits DevExpress.XtraEditors.XtraForm
-    Private Const WM_SETREDRAW As Integer = &HB
 
     Private Function FatoraQuickActionContext(idEditor As TextEdit, nameEditor As ComboBoxEdit) As SilaAccountQuickActionContext
         Return New SilaAccountQuickActionContext() With {

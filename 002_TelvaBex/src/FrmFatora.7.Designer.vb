@@ -43,8 +43,6 @@ Partial Class FrmFatora
     Friend WithEvents barDockControlRight As DevExpress.XtraBars.BarDockControl
     Friend WithEvents BarMakhzonHaraka As DevExpress.XtraBars.BarButtonItem
     Friend WithEvents BarItemHaraka As DevExpress.XtraBars.BarButtonItem
-    Friend WithEvents BarInvoiceOrderDown As DevExpress.XtraBars.BarButtonItem
-    Friend WithEvents BarInvoiceOrderSave As DevExpress.XtraBars.BarButtonItem
     Friend WithEvents PopupMenu1 As DevExpress.XtraBars.PopupMenu
     Friend WithEvents BarDeleteInvoiceLine As DevExpress.XtraBars.BarButtonItem
     Friend WithEvents InvoiceGridToolTipController As DevExpress.Utils.ToolTipController

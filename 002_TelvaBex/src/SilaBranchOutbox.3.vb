@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 Imports System.Data.SqlClient
 
-Partial Public Module SilaBranchOutbox
+Partial Public NotInheritable Class SilaBranchOutbox
 
     Public Const ReasonCardChange As String = "CARD_CHANGE"
     ''' <summary>
@@ -14,7 +14,7 @@ Partial Public Module SilaBranchOutbox
     ''' Runs on the caller's transaction, so the memo bump and the marker update commit or roll back
     ''' together.
     ''' </summary>
-    Friend Function RejudgeDraftMemosOnce(ByVal connection As SqlConnection,
+    Friend Shared Function RejudgeDraftMemosOnce(ByVal connection As SqlConnection,
                                           ByVal transaction As SqlTransaction) As Integer
         ' Runs once per version. The '#' row with KeyId DraftMemoRejudgeKey stores the last
         ' applied version in ChangeNo, and a missing row counts as 0. For deferred 'J' rows that
@@ -52,7 +52,7 @@ Partial Public Module SilaBranchOutbox
         End Using
     End Function
 
-    Private Sub Exec(ByVal connection As SqlConnection, ByVal transaction As SqlTransaction, ByVal sql As String)
+    Private Shared Sub Exec(ByVal connection As SqlConnection, ByVal transaction As SqlTransaction, ByVal sql As String)
         ' This is set before execution, so after an exception it still holds the statement that
         ' failed.
         LastExecSql = sql
@@ -61,7 +61,7 @@ Partial Public Module SilaBranchOutbox
         End Using
     End Sub
 
-    Friend Function RequestIdFor(ByVal seedStamp As String,
+    Friend Shared Function RequestIdFor(ByVal seedStamp As String,
                                  ByVal family As String,
                                  ByVal keyId As Long,
                                  ByVal generation As Integer) As String
@@ -77,7 +77,7 @@ Partial Public Module SilaBranchOutbox
                "-" & hex.Substring(16, 4) & "-" & hex.Substring(20, 12)
     End Function
 
-    Public Function RunOnce(ByVal branchConnectionString As String,
+    Public Shared Function RunOnce(ByVal branchConnectionString As String,
                             ByVal store As VelratoOfflineStore,
                             Optional ByVal settleSeconds As Integer = 5,
                             Optional ByVal maxRows As Integer = 500) As SilaBranchOutboxRunResult
@@ -139,7 +139,7 @@ Partial Public Module SilaBranchOutbox
         Return result
     End Function
 
-    Public Sub MirrorStates(ByVal branchConnectionString As String,
+    Public Shared Sub MirrorStates(ByVal branchConnectionString As String,
                             ByVal store As VelratoOfflineStore)
         If store Is Nothing OrElse Not store.IsProvisioned Then
             Return
@@ -158,7 +158,7 @@ Partial Public Module SilaBranchOutbox
         End Using
     End Sub
 
-    Public Function ReadCounts(ByVal branchConnectionString As String) As SilaBranchOutboxCounts
+    Public Shared Function ReadCounts(ByVal branchConnectionString As String) As SilaBranchOutboxCounts
         Dim counts As New SilaBranchOutboxCounts()
         Using connection As New SqlConnection(branchConnectionString)
             connection.Open()
@@ -243,7 +243,7 @@ Partial Public Module SilaBranchOutbox
         Return counts
     End Function
 
-    Private Sub Bump(ByVal map As SortedDictionary(Of String, Long), ByVal key As String, ByVal n As Long)
+    Private Shared Sub Bump(ByVal map As SortedDictionary(Of String, Long), ByVal key As String, ByVal n As Long)
         Dim current As Long = 0
         ' SortedDictionary rejects a Nothing key, so a null reason is stored under the empty
         ' string.
@@ -251,7 +251,7 @@ Partial Public Module SilaBranchOutbox
         map(If(key, String.Empty)) = current + n
     End Sub
 
-    Public Function CountNewCards(ByVal connection As SqlConnection) As Long
+    Public Shared Function CountNewCards(ByVal connection As SqlConnection) As Long
         ' Returns 0 when either table is missing. It also returns 0 when there is no guard row
         ' with Id 1, because the SELECT then yields no row and ExecuteScalar gives Nothing.
         Using command As New SqlCommand(
@@ -272,7 +272,7 @@ Partial Public Module SilaBranchOutbox
         End Using
     End Function
 
-    Public Function CountUnsettled(ByVal connection As SqlConnection) As Long
+    Public Shared Function CountUnsettled(ByVal connection As SqlConnection) As Long
         If Not CaptureInstalled(connection, Nothing) Then
             ' -1 means capture is not installed, which keeps it apart from a real count of 0.
             Return -1
@@ -290,7 +290,7 @@ Partial Public Module SilaBranchOutbox
         End Using
     End Function
 
-    Public Function ReadHeld(ByVal branchConnectionString As String) As List(Of SilaBranchHeldRow)
+    Public Shared Function ReadHeld(ByVal branchConnectionString As String) As List(Of SilaBranchHeldRow)
         Dim list As New List(Of SilaBranchHeldRow)()
         Using connection As New SqlConnection(branchConnectionString)
             connection.Open()
@@ -443,7 +443,7 @@ Partial Public Module SilaBranchOutbox
         Return list
     End Function
 
-    Public Function RetryRefused(ByVal branchConnectionString As String) As Integer
+    Public Shared Function RetryRefused(ByVal branchConnectionString As String) As Integer
         Try
             Using connection As New SqlConnection(branchConnectionString)
                 connection.Open()
@@ -468,4 +468,4 @@ Partial Public Module SilaBranchOutbox
             Return 0
         End Try
     End Function
-End Module
+End Class

@@ -8,7 +8,7 @@ Imports System.Text.RegularExpressions
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 
-Partial Module SilaCashierAgentHost
+Partial NotInheritable Class SilaCashierAgentHost
     ''' <summary>
     ''' Cap on the summed decoded PDF bytes of one batch: 12582912 = 12 × 1024 × 1024, so 12 MiB.
     ''' </summary>
@@ -21,13 +21,13 @@ Partial Module SilaCashierAgentHost
     ''' Ids being printed right now. A second request arriving mid-print is answered "duplicate"
     ''' rather than printing in parallel.
     ''' </summary>
-    Private ReadOnly _jobsInProgress As HashSet(Of String)
+    Private Shared ReadOnly _jobsInProgress As HashSet(Of String)
 
     ''' <summary>
     ''' Dates stay as plain strings and numbers parse as Decimal, so amounts and timestamps keep
     ''' their exact text.
     ''' </summary>
-    Friend Function ParseToken(text As String) As JToken
+    Friend Shared Function ParseToken(text As String) As JToken
         Using reader As New JsonTextReader(New StringReader(text))
             reader.DateParseHandling = DateParseHandling.None
             reader.FloatParseHandling = FloatParseHandling.Decimal
@@ -35,18 +35,18 @@ Partial Module SilaCashierAgentHost
         End Using
     End Function
 
-    Private Function Json(status As Integer, body As JObject) As AgentResponse
+    Private Shared Function Json(status As Integer, body As JObject) As AgentResponse
         Return New AgentResponse With {.Status = status, .Body = body.ToString(Formatting.None)}
     End Function
 
-    Private Function Failure(status As Integer, code As String) As AgentResponse
+    Private Shared Function Failure(status As Integer, code As String) As AgentResponse
         Return Json(status, New JObject From {
             {"code", code},
             {"message", FailureMessage(code)}
         })
     End Function
 
-    Private Function FailureMessage(code As String) As String
+    Private Shared Function FailureMessage(code As String) As String
         Select Case code
             Case "AGENT_ORIGIN" : Return "هذا الموقع غير مقترن بمساعد الكاشير على هذا الجهاز."
             Case "AGENT_KEY" : Return "مفتاح مساعد الكاشير غير صحيح؛ أعد الاقتران من «إعدادات الطباعة»."
@@ -68,7 +68,7 @@ Partial Module SilaCashierAgentHost
         End Select
     End Function
 
-    Friend Function NormalizeOrigin(text As String) As String
+    Friend Shared Function NormalizeOrigin(text As String) As String
         Dim parsed As Uri = Nothing
         If String.IsNullOrWhiteSpace(text) OrElse Not Uri.TryCreate(text.Trim(), UriKind.Absolute, parsed) Then Return String.Empty
         If parsed.Scheme <> Uri.UriSchemeHttp AndAlso parsed.Scheme <> Uri.UriSchemeHttps Then Return String.Empty
@@ -76,7 +76,7 @@ Partial Module SilaCashierAgentHost
         Return parsed.GetLeftPart(UriPartial.Authority).ToLowerInvariant()
     End Function
 
-    Private Function IsWebOrigin(text As String) As Boolean
+    Private Shared Function IsWebOrigin(text As String) As Boolean
         If NormalizeOrigin(text).Length = 0 Then Return False
         Dim parsed As Uri = Nothing
         If Not Uri.TryCreate(text.Trim(), UriKind.Absolute, parsed) Then Return False
@@ -86,12 +86,12 @@ Partial Module SilaCashierAgentHost
     ''' <summary>
     ''' An invalid first origin never matches, so two unparsable values are not treated as equal.
     ''' </summary>
-    Friend Function SameOrigin(a As String, b As String) As Boolean
+    Friend Shared Function SameOrigin(a As String, b As String) As Boolean
         Dim left As String = NormalizeOrigin(a)
         Return left.Length > 0 AndAlso String.Equals(left, NormalizeOrigin(b), StringComparison.Ordinal)
     End Function
 
-    Private Function StatusJson() As JObject
+    Private Shared Function StatusJson() As JObject
         Dim status As AgentStatus = CurrentStatus()
         Dim printers As New JArray()
         For Each name In InstalledPrinterNames()
@@ -123,7 +123,7 @@ Partial Module SilaCashierAgentHost
         }
     End Function
 
-    Friend Function AgentVersion() As String
+    Friend Shared Function AgentVersion() As String
         Try
             Return Convert.ToString(FileVersionInfo.GetVersionInfo(Application.ExecutablePath).FileVersion, CultureInfo.InvariantCulture)
         Catch
@@ -131,7 +131,7 @@ Partial Module SilaCashierAgentHost
         End Try
     End Function
 
-    Friend Function InstalledPrinterNames() As List(Of String)
+    Friend Shared Function InstalledPrinterNames() As List(Of String)
         Dim names As New List(Of String)
         Try
             For Each name As String In PrinterSettings.InstalledPrinters
@@ -142,7 +142,7 @@ Partial Module SilaCashierAgentHost
         Return names
     End Function
 
-    Friend Function DefaultPrinterName() As String
+    Friend Shared Function DefaultPrinterName() As String
         Try
             Dim settings As New PrinterSettings()
             ' A fresh PrinterSettings points at the system default; when there is none, "" is
@@ -153,7 +153,7 @@ Partial Module SilaCashierAgentHost
         Return String.Empty
     End Function
 
-    Private Function HandlePair(body As JObject, headerOrigin As String) As AgentResponse
+    Private Shared Function HandlePair(body As JObject, headerOrigin As String) As AgentResponse
         Dim candidateOrigin As String = NormalizeOrigin(TextOf(body("origin")))
         If Not IsWebOrigin(TextOf(body("origin"))) Then Throw New AgentFailure(400, "AGENT_INVALID")
         ' A browser Origin header is optional, but when present it must be the site being paired.
@@ -240,7 +240,7 @@ Partial Module SilaCashierAgentHost
     ''' printed only after PrintPdf returns. The claim is released in Finally, so a failed print can
     ''' be retried with the same id.
     ''' </summary>
-    Private Function HandlePrint(body As JObject, pairing As AgentPairing) As AgentResponse
+    Private Shared Function HandlePrint(body As JObject, pairing As AgentPairing) As AgentResponse
         Dim jobId As String = TextOf(body("jobId")).Trim()
         If jobId.Length = 0 OrElse jobId.Length > 100 Then Throw New AgentFailure(400, "AGENT_INVALID")
         SyncLock _gate
@@ -297,7 +297,7 @@ Partial Module SilaCashierAgentHost
     ''' whole batch with nothing printed. Items are tracked as "jobId:0", "jobId:1", and so on, so a
     ''' retry reprints only the items that did not print.
     ''' </summary>
-    Private Function HandlePrintBatch(body As JObject) As AgentResponse
+    Private Shared Function HandlePrintBatch(body As JObject) As AgentResponse
         Dim jobId As String = TextOf(body("jobId")).Trim()
         If jobId.Length = 0 OrElse jobId.Length > 100 Then Throw New AgentFailure(400, "AGENT_INVALID")
         Dim items As JArray = TryCast(body("items"), JArray)
@@ -376,4 +376,4 @@ Partial Module SilaCashierAgentHost
         End Try
     End Function
 
-End Module
+End Class

@@ -12,7 +12,6 @@ Partial Friend NotInheritable Class SilaCashierAgentHost
     Public Const PortInUseText As String = "المنفذ 9471 مستخدم"
     Private Const LogLimitBytes As Long = 1048576
     Private Shared _pairing As AgentPairing
-    Private Const MaxBodyBytes As Long = 12582912
     Private Shared _listener As TcpListener
     Private Shared _serverThread As Threading.Thread
     Private Shared _serverStopping As Boolean

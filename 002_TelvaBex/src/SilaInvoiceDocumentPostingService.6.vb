@@ -1,8 +1,8 @@
 Imports System.Data
 Imports System.Data.SqlClient
 
-Partial Public Module SilaInvoiceDocumentPostingService
-    Friend Function ChangeEffectiveLifecycleNativeWithin(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, actor As Long, restore As Boolean, stamp As Date, expectedSnapshot As String, previewToken As String, beforeCommit As Action) As VelratoInvoicePostingResult
+Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
+    Friend Shared Function ChangeEffectiveLifecycleNativeWithin(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, actor As Long, restore As Boolean, stamp As Date, expectedSnapshot As String, previewToken As String, beforeCommit As Action) As VelratoInvoicePostingResult
         Dim authority = SilaQaidDocumentCommandService.CurrentAuthority.TryCapture()
         ' The captured authority must belong to the same positive actor that is stamped on the
         ' row.
@@ -25,7 +25,7 @@ Partial Public Module SilaInvoiceDocumentPostingService
         End Using
         Return result
     End Function
-    Friend Function ChangeEffectiveLifecycleWithin(con As SqlConnection, tx As SqlTransaction, supplied As SilaInvoicePostingRequest, actor As Long, restore As Boolean, stamp As Date, authorize As Func(Of SqlConnection, SqlTransaction, DataRow, DataRow, DataTable, DataTable, String, Boolean), Optional beforeCommit As Action = Nothing) As VelratoInvoicePostingResult
+    Friend Shared Function ChangeEffectiveLifecycleWithin(con As SqlConnection, tx As SqlTransaction, supplied As SilaInvoicePostingRequest, actor As Long, restore As Boolean, stamp As Date, authorize As Func(Of SqlConnection, SqlTransaction, DataRow, DataRow, DataTable, DataTable, String, Boolean), Optional beforeCommit As Action = Nothing) As VelratoInvoicePostingResult
         ' Every HOLDLOCK read relies on a serializable transaction on this same connection to keep
         ' the locked rows stable until commit.
         If con Is Nothing OrElse tx Is Nothing OrElse tx.Connection IsNot con OrElse tx.IsolationLevel <> IsolationLevel.Serializable OrElse actor <= 0 OrElse authorize Is Nothing Then Throw New InvalidOperationException("يلزم مالك معاملة التصنيع والمستخدم الأصليان.")
@@ -122,7 +122,7 @@ Partial Public Module SilaInvoiceDocumentPostingService
     ''' Row counts precede each set so that an empty set still changes the text. ORDER BY keeps the
     ''' output stable between the two captures.
     ''' </summary>
-    Private Function CaptureEffectiveLifecycleSourceDetails(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, Optional includeHeader As Boolean = False) As String
+    Private Shared Function CaptureEffectiveLifecycleSourceDetails(con As SqlConnection, tx As SqlTransaction, invoice As Long, sheet As Long, Optional includeHeader As Boolean = False) As String
         Dim builder As New System.Text.StringBuilder()
         If includeHeader Then
             Dim headers = Query(con, tx, "SELECT * FROM dbo.TblFatora WITH(HOLDLOCK) WHERE FatoraID=@id AND DocumentType=@sheet", "@id", invoice, "@sheet", sheet)
@@ -141,7 +141,7 @@ Partial Public Module SilaInvoiceDocumentPostingService
         Return builder.ToString()
     End Function
 
-    Private Sub AppendEffectiveLifecycleRow(builder As Text.StringBuilder, row As DataRow)
+    Private Shared Sub AppendEffectiveLifecycleRow(builder As Text.StringBuilder, row As DataRow)
         builder.Append("typed-row;")
         For Each column As DataColumn In row.Table.Columns
             ' Recording the type and a null marker per column lets a null and an empty value, or a
@@ -156,7 +156,7 @@ Partial Public Module SilaInvoiceDocumentPostingService
     ''' or roles. Headers are included for every document except the root, whose header changes on
     ''' purpose here and is checked column by column instead.
     ''' </summary>
-    Private Function CaptureEffectiveLifecycleLineage(con As SqlConnection, tx As SqlTransaction, root As Long, rootSheet As Long) As String
+    Private Shared Function CaptureEffectiveLifecycleLineage(con As SqlConnection, tx As SqlTransaction, root As Long, rootSheet As Long) As String
         Dim builder As New System.Text.StringBuilder()
         Dim included As New HashSet(Of String)(StringComparer.Ordinal)
         Dim links = Query(con, tx, "SELECT * FROM dbo.TblInventoryEffectiveMovementLink WITH(HOLDLOCK) ORDER BY EffectiveMovementLinkID")
@@ -176,14 +176,14 @@ Partial Public Module SilaInvoiceDocumentPostingService
     ''' This is SHA-256 over the joined fields, returned as 64 uppercase hex characters with no
     ''' dashes. The same actor and request always give the same revision.
     ''' </summary>
-    Private Function EffectiveOperationRevision(request As SilaInvoicePostingRequest, actor As Long) As String
+    Private Shared Function EffectiveOperationRevision(request As SilaInvoicePostingRequest, actor As Long) As String
         Dim payload = actor.ToString(Globalization.CultureInfo.InvariantCulture) & ":" & request.FatoraID.ToString(Globalization.CultureInfo.InvariantCulture) & ":" & request.SheetID.ToString(Globalization.CultureInfo.InvariantCulture) & ":" & request.EffectiveCorrectionSheetID.ToString(Globalization.CultureInfo.InvariantCulture) & ":" & request.DocumentWait.ToString(Globalization.CultureInfo.InvariantCulture) & ":" & request.ExpectedDocumentSnapshot & ":" & request.RevaluationPreviewToken
         Using digest = Security.Cryptography.SHA256.Create()
             Return BitConverter.ToString(digest.ComputeHash(Text.Encoding.UTF8.GetBytes(payload))).Replace("-", "")
         End Using
     End Function
 
-    Private Function CopyEffectiveSaveRequest(source As SilaInvoicePostingRequest) As SilaInvoicePostingRequest
+    Private Shared Function CopyEffectiveSaveRequest(source As SilaInvoicePostingRequest) As SilaInvoicePostingRequest
         ' Allocation inputs must already be saved, because only the stored batch is used.
         If (source.AllocationInputs IsNot Nothing AndAlso source.AllocationInputs.Count > 0) OrElse (source.AllocationPercentages IsNot Nothing AndAlso source.AllocationPercentages.Count > 0) Then Throw New InvalidOperationException("احفظ مدخلات توزيع المسودة قبل إنشاء الأثر.")
         If source.ManufacturingOutputs Is Nothing Then Throw New InvalidOperationException("يلزم التقاط منتجات المسودة الأصلية كاملة.")
@@ -200,7 +200,7 @@ Partial Public Module SilaInvoiceDocumentPostingService
         Return copied
     End Function
 
-    Private Function EffectSourceIsManufacturing(con As SqlConnection, tx As SqlTransaction, movement As Long) As Boolean
+    Private Shared Function EffectSourceIsManufacturing(con As SqlConnection, tx As SqlTransaction, movement As Long) As Boolean
         Return Convert.ToInt32(Scalar(con, tx, "SELECT COUNT(*) FROM dbo.TblFatoraHaraka h WITH(HOLDLOCK) JOIN dbo.TblSheet s WITH(HOLDLOCK) ON s.SheetID=h.DocumentType WHERE h.IDNumber=@id AND s.DocumentType=14", "@id", movement), Globalization.CultureInfo.InvariantCulture) > 0
     End Function
-End Module
+End Class

@@ -1,7 +1,7 @@
 Imports System.Globalization
 Imports Telegram.Bot.Types.ReplyMarkups
 
-Partial Public Module SilaInvoiceEntryService
+Partial Public NotInheritable Class SilaInvoiceEntryService
 
     Private Const PendingApprovalSheet As String = "invoice_approval_sheet"
     Private Const PendingApprovalReview As String = "invoice_approval_review"
@@ -10,7 +10,7 @@ Partial Public Module SilaInvoiceEntryService
     ''' Each button carries a prefix and the session ID. Telegram limits callback data to 64 bytes,
     ''' so the prefix and ID together must fit within that limit.
     ''' </summary>
-    Private Function BuildItemCreateConfirmationKeyboard(sessionId As String, Optional logContext As SilaAiLogContext = Nothing) As InlineKeyboardMarkup
+    Private Shared Function BuildItemCreateConfirmationKeyboard(sessionId As String, Optional logContext As SilaAiLogContext = Nothing) As InlineKeyboardMarkup
         Dim confirmData As String = "icc|" & sessionId
         Dim editData As String = "ice|" & sessionId
         Dim cancelData As String = "icx|" & sessionId
@@ -22,7 +22,7 @@ Partial Public Module SilaInvoiceEntryService
         Return New InlineKeyboardMarkup(rows)
     End Function
 
-    Private Function StartInvoiceApproval(chatId As Long, userText As String, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function StartInvoiceApproval(chatId As Long, userText As String, logContext As SilaAiLogContext) As SilaProcessResult
         Dim draft As SilaInvoiceApprovalDraft
         draft = New SilaInvoiceApprovalDraft() With {
             .ChatId = chatId,
@@ -39,7 +39,7 @@ Partial Public Module SilaInvoiceEntryService
         Return ContinueInvoiceApproval(chatId, draft, logContext)
     End Function
 
-    Private Function ContinueInvoiceApproval(chatId As Long, draft As SilaInvoiceApprovalDraft, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function ContinueInvoiceApproval(chatId As Long, draft As SilaInvoiceApprovalDraft, logContext As SilaAiLogContext) As SilaProcessResult
         Dim resolveSheetResult As SilaProcessResult
         Dim detailsError As String = ""
         Dim session As SilaPendingPlanSession
@@ -58,7 +58,7 @@ Partial Public Module SilaInvoiceEntryService
         Return SilaProcessResult.CreateNeedUserPick(BuildApprovalConfirmationMessage(draft), keyboard, session)
     End Function
 
-    Private Function ProcessApprovalPick(chatId As Long, pending As SilaPendingPlanSession, entityType As String, entityId As Integer, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function ProcessApprovalPick(chatId As Long, pending As SilaPendingPlanSession, entityType As String, entityId As Integer, logContext As SilaAiLogContext) As SilaProcessResult
         Dim draft As SilaInvoiceApprovalDraft
         If pending Is Nothing Then Return SilaProcessResult.CreateFailure("انتهت جلسة اختيار اعتماد الفاتورة.", "")
         draft = DeserializeApprovalDraft(pending.PendingPlanJson)
@@ -86,7 +86,7 @@ Partial Public Module SilaInvoiceEntryService
         Return ContinueInvoiceApproval(chatId, draft, logContext)
     End Function
 
-    Private Function ProcessApprovalCallback(chatId As Long, actionName As String, sessionId As String, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function ProcessApprovalCallback(chatId As Long, actionName As String, sessionId As String, logContext As SilaAiLogContext) As SilaProcessResult
         ' Review only reads the session. It shows the confirmation again and the session stays
         ' usable.
         If String.Equals(actionName, PendingApprovalReview, StringComparison.OrdinalIgnoreCase) Then
@@ -165,7 +165,7 @@ Partial Public Module SilaInvoiceEntryService
         Return SilaProcessResult.CreateSuccess(message, "", 1, "invoice_approval_saved", "", "", "", "application/pdf")
     End Function
 
-    Private Function TryContinuePendingDraft(chatId As Long, userText As String, logContext As SilaAiLogContext, ByRef result As SilaProcessResult) As Boolean
+    Private Shared Function TryContinuePendingDraft(chatId As Long, userText As String, logContext As SilaAiLogContext, ByRef result As SilaProcessResult) As Boolean
         result = Nothing
         Dim pending As SilaPendingPlanSession = Nothing
         Dim errorText As String = ""
@@ -395,7 +395,7 @@ Partial Public Module SilaInvoiceEntryService
         Return False
     End Function
 
-    Private Function BuildDraftFromText(chatId As Long, userText As String, logContext As SilaAiLogContext) As VelratoInvoiceEntryDraft
+    Private Shared Function BuildDraftFromText(chatId As Long, userText As String, logContext As SilaAiLogContext) As VelratoInvoiceEntryDraft
         Dim draft As VelratoInvoiceEntryDraft
         draft = New VelratoInvoiceEntryDraft() With {
             .ChatId = chatId,
@@ -427,7 +427,7 @@ Partial Public Module SilaInvoiceEntryService
     ''' user is therefore asked one thing at a time, in this order: sheet, account, store, items,
     ''' currency, cost center, prices.
     ''' </summary>
-    Private Function ContinueDraft(chatId As Long, draft As VelratoInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function ContinueDraft(chatId As Long, draft As VelratoInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
         Dim sheetResult As SilaProcessResult = EnsureSheetResolved(chatId, draft, logContext)
         If sheetResult IsNot Nothing Then Return sheetResult
 
@@ -498,7 +498,7 @@ Partial Public Module SilaInvoiceEntryService
         Return SilaProcessResult.CreateNeedUserPick(BuildConfirmationMessage(draft, logContext), keyboard, session)
     End Function
 
-    Private Function EnsureSheetResolved(chatId As Long, draft As VelratoInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function EnsureSheetResolved(chatId As Long, draft As VelratoInvoiceEntryDraft, logContext As SilaAiLogContext) As SilaProcessResult
         ' A sheet that is already set is never asked for again.
         If draft.SheetId > 0 Then
             Return Nothing
@@ -547,4 +547,4 @@ Partial Public Module SilaInvoiceEntryService
         Return SilaProcessResult.CreateNeedUserPick("اختر دفتر الفاتورة:", keyboard, session)
     End Function
 
-End Module
+End Class

@@ -1,11 +1,11 @@
 Option Strict On
 Option Explicit On
 
-Partial Public Module SilaReportWizardService
+Partial Public NotInheritable Class SilaReportWizardService
 
 #Region "Wizard execution"
 
-    Private Function ResolveSlotDisplayText(slotKey As String, valueId As Integer, fallbackText As String, logContext As SilaAiLogContext) As String
+    Private Shared Function ResolveSlotDisplayText(slotKey As String, valueId As Integer, fallbackText As String, logContext As SilaAiLogContext) As String
         If valueId <= 0 Then
             Return If(fallbackText, "")
         End If
@@ -28,7 +28,7 @@ Partial Public Module SilaReportWizardService
         Return If(fallbackText, "")
     End Function
 
-    Private Function SkipRemainingOptionalSlots(draft As SilaReportWizardDraft) As Integer
+    Private Shared Function SkipRemainingOptionalSlots(draft As SilaReportWizardDraft) As Integer
         If draft Is Nothing OrElse draft.Slots Is Nothing Then Return 0
 
         Dim skippedCount As Integer = 0
@@ -47,7 +47,7 @@ Partial Public Module SilaReportWizardService
     End Function
 
 
-    Private Function BuildConfirmationResult(pending As SilaPendingPlanSession, draft As SilaReportWizardDraft, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function BuildConfirmationResult(pending As SilaPendingPlanSession, draft As SilaReportWizardDraft, logContext As SilaAiLogContext) As SilaProcessResult
         Dim patchedConfirmation As SilaProcessResult = TryBuildPatchedConfirmationResult(pending, draft, logContext)
         If patchedConfirmation IsNot Nothing Then Return patchedConfirmation
 
@@ -64,7 +64,7 @@ Partial Public Module SilaReportWizardService
             pending)
     End Function
 
-    Private Function ExecuteWizard(pending As SilaPendingPlanSession, draft As SilaReportWizardDraft, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function ExecuteWizard(pending As SilaPendingPlanSession, draft As SilaReportWizardDraft, logContext As SilaAiLogContext) As SilaProcessResult
         Dim removedPending As SilaPendingPlanSession = Nothing
         Dim removeReason As String = ""
         If Not SilaAiSessionStore.TryConsumePendingPlan(pending.SessionId, pending.ChatId, removedPending, removeReason) Then
@@ -97,7 +97,7 @@ Partial Public Module SilaReportWizardService
         Return result
     End Function
 
-    Private Function TryExecuteSpecializedService(chatId As Long, draft As SilaReportWizardDraft, logContext As SilaAiLogContext) As SilaProcessResult
+    Private Shared Function TryExecuteSpecializedService(chatId As Long, draft As SilaReportWizardDraft, logContext As SilaAiLogContext) As SilaProcessResult
         Dim option1 As SilaReportWizardOption = FindOption(draft.CategoryKey, draft.OptionKey)
         Dim syntheticText As String = BuildSyntheticUserText(draft, option1)
         Dim result As SilaProcessResult = Nothing
@@ -120,11 +120,11 @@ Partial Public Module SilaReportWizardService
 
 #Region "Detection"
 
-    Private Function DetectGeneralReportCategory(text As String) As String
+    Private Shared Function DetectGeneralReportCategory(text As String) As String
         Return DetectGeneralReportCategoryPatched(TelvaBex.SilaResultFormatter.NormalizeIncomingText(text, Nothing))
     End Function
 
 #End Region
 
 
-End Module
+End Class

@@ -3,14 +3,6 @@ Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaWebRequests
 
-    ''' <summary>
-    ''' TOP(1) has no ORDER BY, so any captured desktop request for the document may supply the
-    ''' time.
-    ''' </summary>
-    Friend Const DesktopCaptureApplySql As String = "OUTER APPLY(SELECT TOP(1) r.CapturedUtc FROM sila_web.Request r WHERE r.Origin='desktop' AND r.SheetID=b.DocumentType AND r.DocumentID=b.FatoraID AND r.CapturedUtc IS NOT NULL) dr "
-
-    Friend Const DesktopCaptureBeforeSql As String = "1=CASE WHEN dr.CapturedUtc IS NOT NULL THEN CASE WHEN dr.CapturedUtc<@cap THEN 1 ELSE 0 END WHEN b.SaveDate IS NULL THEN 1 WHEN DATEADD(minute,-DATEDIFF(minute,SYSUTCDATETIME(),SYSDATETIME()),CAST(b.SaveDate AS datetime)+CAST(ISNULL(b.SaveTime,CAST('00:00' AS time)) AS datetime))<@cap THEN 1 ELSE 0 END "
-
 #Region "Item Price"
 
     ''' <summary>

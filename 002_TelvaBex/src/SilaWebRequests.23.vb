@@ -3,8 +3,6 @@ Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaWebRequests
 
-    Private Const ImportMaxCellChars As Integer = 4000
-
     Private Shared Function SaveCategoryCard(ByVal c As SqlClient.SqlConnection, ByVal tx As SqlClient.SqlTransaction, ByVal user As WebUser,
                                              ByVal body As JObject, Optional ByVal request As DataRow = Nothing) As Outcome
         ' Idempotency = name uniqueness: an existing active category with the same

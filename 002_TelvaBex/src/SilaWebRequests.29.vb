@@ -5,9 +5,9 @@ Imports System.Data
 Imports System.Data.SqlClient
 Imports Newtonsoft.Json.Linq
 
-Partial Public Module SilaWebRequests
+Partial Public NotInheritable Class SilaWebRequests
 
-    Private Function AttachmentCommit(c As SqlConnection, tx As SqlTransaction,
+    Private Shared Function AttachmentCommit(c As SqlConnection, tx As SqlTransaction,
                                       user As WebUser, body As JObject) As Outcome
         Allow(body, "", "version", "client_time", "family", "sheet_id", "document_id", "token")
         Dim record As AttachmentRecord = AttachmentRecordOf(c, tx, user, body)
@@ -88,7 +88,7 @@ Partial Public Module SilaWebRequests
             .ResultJson = payload.ToString(Newtonsoft.Json.Formatting.None)}
     End Function
 
-    Private Function AttachmentDelete(c As SqlConnection, tx As SqlTransaction,
+    Private Shared Function AttachmentDelete(c As SqlConnection, tx As SqlTransaction,
                                       user As WebUser, body As JObject) As Outcome
         Allow(body, "", "version", "client_time", "file_id", "reason")
         Dim fileID As Integer = Id(body, "file_id", "file_id", True)
@@ -138,7 +138,7 @@ Partial Public Module SilaWebRequests
             .ResultCode = "attachment.deleted"}
     End Function
 
-    Private Sub DemandAttachmentWrite(user As WebUser, record As AttachmentRecord, permissionKey As String)
+    Private Shared Sub DemandAttachmentWrite(user As WebUser, record As AttachmentRecord, permissionKey As String)
         Dim allowed As Boolean
         ' An exception from the licence check counts as unlicensed. The checks run in order:
         ' licence, then permission, then document lock.
@@ -152,7 +152,7 @@ Partial Public Module SilaWebRequests
         If record.Locked Then Throw New SilaWebRejection(BranchDocLockedCode, "document_id")
     End Sub
 
-    Private Function AttachmentRecordOf(c As SqlConnection, tx As SqlTransaction, user As WebUser,
+    Private Shared Function AttachmentRecordOf(c As SqlConnection, tx As SqlTransaction, user As WebUser,
                                         body As JObject) As AttachmentRecord
         Dim family As String = Text(body, "family", 20, "family")
         If Not AttachmentFamilies.Contains(family) Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "family")
@@ -169,7 +169,7 @@ Partial Public Module SilaWebRequests
         Return LoadAttachmentRecord(c, tx, user, family, sheetId, documentId)
     End Function
 
-    Private Function AttachmentRecordOfFile(c As SqlConnection, tx As SqlTransaction, user As WebUser,
+    Private Shared Function AttachmentRecordOfFile(c As SqlConnection, tx As SqlTransaction, user As WebUser,
                                             archiveType As Long, archiveId As Long,
                                             fileId As Integer) As AttachmentRecord
         Dim record As AttachmentRecord
@@ -230,7 +230,7 @@ Partial Public Module SilaWebRequests
         Return record
     End Function
 
-    Private Function LoadAttachmentRecord(c As SqlConnection, tx As SqlTransaction, user As WebUser,
+    Private Shared Function LoadAttachmentRecord(c As SqlConnection, tx As SqlTransaction, user As WebUser,
                                           family As String, sheetId As Integer,
                                           documentId As Integer) As AttachmentRecord
         Dim row As DataRow, permissionKey As String, resourceKey As String, docNo As String = ""
@@ -351,7 +351,7 @@ Partial Public Module SilaWebRequests
         Return record
     End Function
 
-    Private Function AttachmentHeader(c As SqlConnection, tx As SqlTransaction, sql As String,
+    Private Shared Function AttachmentHeader(c As SqlConnection, tx As SqlTransaction, sql As String,
                                       sheetId As Integer, documentId As Integer) As DataRow
         Dim table As DataTable = SilaStoreRepository.Table(c, tx, sql, "@d", documentId, "@s", sheetId)
         ' Zero or several matching headers both count as not found.
@@ -359,7 +359,7 @@ Partial Public Module SilaWebRequests
         Return table.Rows(0)
     End Function
 
-    Private Sub DemandAttachmentBook(c As SqlConnection, tx As SqlTransaction, user As WebUser, sheetId As Integer)
+    Private Shared Sub DemandAttachmentBook(c As SqlConnection, tx As SqlTransaction, user As WebUser, sheetId As Integer)
         ' The user's groups are the user's own GroupNo when above 0, plus every security-role
         ' group. The sheet must be linked to at least one of them.
         If CountOf(c, tx,
@@ -371,10 +371,10 @@ Partial Public Module SilaWebRequests
         End If
     End Sub
 
-    Private Function Clip(value As String, length As Integer) As String
+    Private Shared Function Clip(value As String, length As Integer) As String
         ' Longer text is cut to its first length characters; for example, 1200 characters become
         ' 1000.
         Return If(value.Length <= length, value, value.Substring(0, length))
     End Function
 
-End Module
+End Class

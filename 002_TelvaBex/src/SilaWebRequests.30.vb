@@ -6,8 +6,6 @@ Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaWebRequests
 
-    Private Const ImportMaxCellChars As Integer = 4000
-
     Private Shared Function ImportRowsOf(body As JObject, setup As ImportSetup) As List(Of SilaImportRow)
         Dim array = TryCast(body("rows"), JArray)
         If array Is Nothing OrElse array.Count = 0 Then Throw New SilaWebRejection("WEB_LINES_REQUIRED", "rows")

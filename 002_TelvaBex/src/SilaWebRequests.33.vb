@@ -2,8 +2,6 @@ Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaWebRequests
 
-    Private Const ImportMaxCellChars As Integer = 4000
-
 #Region "Orders - scope-2 commands"
 
     Private Shared Function OrderPriceCommand(c As SqlClient.SqlConnection,

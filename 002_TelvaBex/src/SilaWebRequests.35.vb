@@ -56,7 +56,6 @@ Partial Public NotInheritable Class SilaWebRequests
       String.Equals(Convert.ToString(row("Origin"), CultureInfo.InvariantCulture), DesktopOrigin, StringComparison.Ordinal)
     End Function
 
-    Private Const WebSettingsSql As String = "SELECT * FROM sila_web.Settings WHERE Id=1 AND Enabled=1"
     Private Shared Function OfflineKeyNames() As String()
         If Not desktopRequestActive Then Return WebOfflineKeys
         Return DesktopOfflineKeys

@@ -4,11 +4,6 @@ Imports System.Text.RegularExpressions
 Partial Public NotInheritable Class SilaWebRequests
 
     ' Desktop shift-close fact validation
-    Private Const ShiftPendingCountSql As String = "SELECT (SELECT COUNT(*) FROM dbo.TblFatora a WHERE a.ShiftID=@s AND ISNULL(a.Del,0)<>1 AND ISNULL(a.DocumentWait,0)=1)" & vbCrLf & _
-                                                    " +(SELECT COUNT(*) FROM dbo.TblEsal a WHERE a.ShiftID=@s AND ISNULL(a.Del,0)<>1 AND ISNULL(a.DocumentWait,0)=1)" & vbCrLf & _
-                                                    " +(SELECT COUNT(*) FROM dbo.TblQaidNo n WHERE n.ShiftID=@s AND ISNULL(n.Del,0)<>1 AND ISNULL(n.DocumentWait,0)=1" & vbCrLf & _
-                                                    "    AND NOT EXISTS(SELECT 1 FROM dbo.TblFatora f WHERE f.ShiftID=@s AND f.FatoraID=n.DocumentID AND f.DocumentType=n.DocumentType)" & vbCrLf & _
-                                                    "    AND NOT EXISTS(SELECT 1 FROM dbo.TblEsal e WHERE e.ShiftID=@s AND e.EsalID=n.DocumentID AND e.DocumentType=n.DocumentType))"
 
     Private Shared Sub DesktopCloseFacts(ByVal c As SqlClient.SqlConnection, ByVal tx As SqlClient.SqlTransaction, ByVal row As DataRow, ByVal shiftId As Long, ByVal offline As OfflineCapture, ByVal moment As DateTime, ByVal openSeq As Long, ByVal reasons As List(Of SilaWebRejection))
         Dim device As String = offline.Device

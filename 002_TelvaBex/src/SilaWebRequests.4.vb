@@ -154,6 +154,4 @@ Partial Public NotInheritable Class SilaWebRequests
         Return If(r.Length <= MAX, r, r.Substring(0, MAX))
     End Function
 
-    Private Const ImportMaxCellChars = 4000, ImportMaxDocumentRows = 200
-
 End Class

@@ -7,7 +7,6 @@ Partial Public NotInheritable Class SilaWebRequests
     ' comes back pending unless the force flag applies it.
 
     ' Import and card limits.
-    Private Const ItemImageMaxBytes As Integer = 1024 * 1024
     ' The card reasons are rule ids, shared with the desktop window.
 
     ' The item card fields.

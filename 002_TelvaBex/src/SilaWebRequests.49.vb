@@ -8,12 +8,6 @@ Partial Public NotInheritable Class SilaWebRequests
 
     ' scalar SQL for the open-docs-block-close check: pending-review documents
     ' anchored to the shift.
-    Private Const ShiftPendingCountSql As String =
-        "SELECT (SELECT COUNT(*) FROM dbo.TblFatora a WHERE a.ShiftID=@s AND ISNULL(a.Del,0)<>1 AND ISNULL(a.DocumentWait,0)=1)" & vbCrLf &
-        " +(SELECT COUNT(*) FROM dbo.TblEsal a WHERE a.ShiftID=@s AND ISNULL(a.Del,0)<>1 AND ISNULL(a.DocumentWait,0)=1)" & vbCrLf &
-        " +(SELECT COUNT(*) FROM dbo.TblQaidNo n WHERE n.ShiftID=@s AND ISNULL(n.Del,0)<>1 AND ISNULL(n.DocumentWait,0)=1" & vbCrLf &
-        "    AND NOT EXISTS(SELECT 1 FROM dbo.TblFatora f WHERE f.ShiftID=@s AND f.FatoraID=n.DocumentID AND f.DocumentType=n.DocumentType)" & vbCrLf &
-        "    AND NOT EXISTS(SELECT 1 FROM dbo.TblEsal e WHERE e.ShiftID=@s AND e.EsalID=n.DocumentID AND e.DocumentType=n.DocumentType))"
 
     ' desktop review reason codes.
 

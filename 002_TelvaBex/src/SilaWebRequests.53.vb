@@ -4,15 +4,6 @@ Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaWebRequests
 
-    Private Const ImportMaxCellChars As Integer = 4000
-
-    ''' <summary>
-    ''' A quoted, comma-separated list placed into SQL text. Every kind added must keep its quotes.
-    ''' </summary>
-    Private Const DesktopInvoiceKindsSql As String = "'sale.invoice','sale.return','purchase.invoice','purchase.return','sale.quotation','sale.supplyorder','purchase.quotation','purchase.order','stock.transfer','stock.issue','stock.receipt','stock.opening','manufacturing.create'"
-
-    Private Const DesktopOrderKindsSql As String = "'sale.supplyorder','purchase.order','sale.quotation','purchase.quotation'"
-
     Private Shared Sub DesktopWorkOrderFinish(ByVal c As SqlConnection, ByVal tx As SqlTransaction, ByVal result As Outcome)
         ' Read and clear before any early return, so a later request on the same thread never
         ' finds leftover fields.

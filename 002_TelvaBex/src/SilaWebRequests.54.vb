@@ -4,9 +4,6 @@ Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaWebRequests
 
-    Private Const ImportMaxCellChars As Integer = 4000
-    Private Const DesktopOrderKindsSql As String = "'sale.supplyorder','purchase.order','sale.quotation','purchase.quotation'"
-
     Private Shared Function DesktopOrderPrice(c As SqlConnection, tx As SqlTransaction, request As DataRow, user As WebUser, body As JObject) As Outcome
         Allow(body, "", DesktopOrderPriceFields)
         Dim capture = OfflineOf(body)

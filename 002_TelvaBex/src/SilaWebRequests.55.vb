@@ -3,8 +3,6 @@ Imports System.Globalization
 Imports Newtonsoft.Json.Linq
 Partial Public NotInheritable Class SilaWebRequests
 
-    Private Const ImportMaxCellChars As Integer = 4000
-
     ''' <summary>
     ''' Returns the payroll run already made for this request, or 0 if none. When no run id was
     ''' noted, it takes the oldest undeleted run after BaseRunID with the same user and period. This

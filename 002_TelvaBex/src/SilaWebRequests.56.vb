@@ -11,8 +11,6 @@ Imports ZaldaTor.Core
 Partial Public NotInheritable Class SilaWebRequests
 
 
-    Const ImportMaxCellChars As Integer = 4000
-
     ''' <summary>
     ''' Among several requests with the same reference, a finished one wins over one awaiting
     ''' approval, which wins over one still queued. Ties go to the newest.

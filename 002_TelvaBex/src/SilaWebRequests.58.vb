@@ -2,7 +2,6 @@ Imports System.Data.SqlClient
 Imports Newtonsoft.Json.Linq
 
 Partial Public NotInheritable Class SilaWebRequests
-    Private Const ImportMaxCellChars As Integer = 4000
 
     ''' <summary>
     ''' Checks every group, operation and cut before the first insert. Every fail() call returns

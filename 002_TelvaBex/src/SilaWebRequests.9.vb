@@ -205,16 +205,6 @@ Partial Public NotInheritable Class SilaWebRequests
         Return Convert.ToString(cat("ItemType"), CultureInfo.InvariantCulture).Trim() = "1" OrElse user.Can("sales.changeprice.access")
     End Function
 
-    ''' <summary>
-    ''' PurchasePrice is the last purchase price per base unit times UnitKmia. It falls back to
-    ''' ItemCost/CurrSarf. NULLIF makes a zero rate give NULL instead of a division error. Example:
-    ''' no history, ItemCost 30, CurrSarf 3, UnitKmia 12 gives 120.000. A last price of 2.5 gives
-    ''' 30.000.
-    ''' </summary>
-    Friend Const DefaultPriceSql As String = "SELECT CONVERT(decimal(18,3),ROUND(ISNULL(NULLIF(lp.LastPrice,0),i.ItemCost/NULLIF(cu.CurrSarf,0))*u.UnitKmia,3)) PurchasePrice,CONVERT(decimal(18,3),ROUND(ISNULL(i.ItemCost,0)/NULLIF(cu.CurrSarf,0)*u.UnitKmia,3)) CostPrice,CONVERT(decimal(28,6),ROUND(ISNULL(NULLIF(lp.LastPrice,0),i.ItemCost/NULLIF(cu.CurrSarf,0))*u.UnitKmia,6)) PurchasePrice6 FROM dbo.TblItem i JOIN dbo.TblUnity u ON u.ItemID=i.ItemID JOIN dbo.TblCurrency cu ON cu.CurrID=@c OUTER APPLY(SELECT TOP(1) ROUND(a.CurrSar/ISNULL(NULLIF(a.UnitKmia,0),1),3) LastPrice FROM dbo.TblFatoraHaraka a JOIN dbo.TblFatora b ON a.FatoraID=b.FatoraID AND a.DocumentType=b.DocumentType JOIN dbo.TblSheet s ON a.DocumentType=s.SheetID WHERE a.ItemID=i.ItemID AND a.CurrID=cu.CurrID AND s.DocumentType IN(2,6,14) AND a.KmiaShra>0 AND ISNULL(a.KmiaPay,0)=0 AND ISNULL(s.StopFatoraHaraka,0)<>1 AND b.DocumentWait<>1 AND b.Del<>1 ORDER BY b.DocumentDate DESC,a.IDNumber DESC) lp WHERE i.ItemID=@i AND u.UnitID=@u"
-
-    Friend Const DesktopCaptureApplySql As String = "OUTER APPLY(SELECT TOP(1) r.CapturedUtc FROM sila_web.Request r WHERE r.Origin='desktop' AND r.SheetID=b.DocumentType AND r.DocumentID=b.FatoraID AND r.CapturedUtc IS NOT NULL) dr "
-
     ' Without a capture time the plain DefaultPriceSql is returned; otherwise
     ' price history is limited to entries before @cap.
     Friend Shared Function DefaultPriceSqlFor(capturedUtc As System.Nullable(Of DateTime), costOverride As Boolean) As String

@@ -166,12 +166,6 @@ Partial Public NotInheritable Class SilaWebRequests
      "IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = 'IX_TblUserShift_ShiftNo' AND object_id = OBJECT_ID(N'dbo.TblUserShift')) SET @NeedsUpdate = 1" & vbCrLf & _
      "IF OBJECT_ID(N'sila_web.ShiftAction', 'U') IS NULL OR OBJECT_ID(N'sila_web.v1_core_shift_accounts', 'IF') IS NULL SET @NeedsUpdate = 1" & vbCrLf & _
      "SELECT @NeedsUpdate"
-    Private Const ShiftPendingCountSql As String = _
-     "SELECT (SELECT COUNT(*) FROM dbo.TblFatora a WHERE a.ShiftID=@s AND ISNULL(a.Del,0)<>1 AND ISNULL(a.DocumentWait,0)=1)" & vbCrLf & _
-     " +(SELECT COUNT(*) FROM dbo.TblEsal a WHERE a.ShiftID=@s AND ISNULL(a.Del,0)<>1 AND ISNULL(a.DocumentWait,0)=1)" & vbCrLf & _
-        " +(SELECT COUNT(*) FROM dbo.TblQaidNo n WHERE n.ShiftID=@s AND ISNULL(n.Del,0)<>1 AND ISNULL(n.DocumentWait,0)=1" & vbCrLf & _
-        "    AND NOT EXISTS(SELECT 1 FROM dbo.TblFatora f WHERE f.ShiftID=@s AND f.FatoraID=n.DocumentID AND f.DocumentType=n.DocumentType)" & vbCrLf & _
-        "    AND NOT EXISTS(SELECT 1 FROM dbo.TblEsal e WHERE e.ShiftID=@s AND e.EsalID=n.DocumentID AND e.DocumentType=n.DocumentType))"
     ''' <summary>
     ''' These are Shared, not ThreadStatic, so an assignment is seen by every thread. Both are
     ''' Nothing until set.
@@ -193,7 +187,6 @@ Partial Public NotInheritable Class SilaWebRequests
     ''' </summary>
     Private Const ImportMaxSheetRows As Integer = 2000
     Private Const ImportMaxColumns As Integer = 100
-    Private Const ImportMaxCellChars As Integer = 4000
     ' Cards stay below the server JSON-response proof budget; documents stay numerous but line-bounded.
     Private Const ImportMaxCardRows As Integer = 2000
     Private Const ImportMaxDocumentRows As Integer = 200
@@ -363,12 +356,6 @@ Partial Public NotInheritable Class SilaWebRequests
     Friend Const DesktopLinkWaitingCode As String = "WEB_DESKTOP_LINK_WAITING"
     Friend Const DesktopExpensesNotWrittenCode As String = "WEB_DESKTOP_EXPENSES_NOT_WRITTEN"
     Friend Const DesktopExpensesRightCode As String = "WEB_DESKTOP_EXPENSES_RIGHT"
-    Private Const DesktopLinkRefSql As String = _
-"SELECT TOP(1) State,ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID FROM sila_web.Request " & _
-"WHERE Origin='desktop' AND OfflineDevice=@d AND OfflineRef=@r " & _
-"AND Kind IN('sale.invoice','sale.return','purchase.invoice','purchase.return','sale.quotation','sale.supplyorder'," & _
-"'purchase.quotation','purchase.order','stock.transfer','stock.issue','stock.receipt','stock.opening','manufacturing.create') " & _
-"ORDER BY CASE State WHEN 'done' THEN 0 WHEN 'awaiting_approval' THEN 1 WHEN 'pending' THEN 2 WHEN 'processing' THEN 2 ELSE 3 END,ReceivedUtc DESC"
     Friend Const DesktopMarbleReviewCode As String = "WEB_DESKTOP_MARBLE_REVIEW"
     Friend Const DesktopSlabMissingCode As String = "WEB_DESKTOP_SLAB_MISSING"
     Friend Const DesktopSlabSoldCode As String = "WEB_DESKTOP_SLAB_SOLD"
