@@ -42,26 +42,6 @@ Partial Public Class FrmBranchServerSetup
 
 #Region "Variables"
 
-    ''' <summary>
-    ''' Only code in the same assembly can set these Friend members, and each stays Nothing until
-    ''' something assigns it.
-    ''' </summary>
-    Friend Property ElevatedRunner As ISilaBranchElevatedRunner
-    Friend Property TestTargetDatabase As String
-    Friend Property TestRegistryDatabase As String
-    Friend Property TestWorkFolder As String
-    Friend Property TestLoginName As String
-    ''' <summary>
-    ''' The form does not choose the meaning of the Boolean argument or the Integer result. Whoever
-    ''' supplies the delegate fixes it.
-    ''' </summary>
-    Friend Property MainDeviceInstaller As Func(Of Boolean, Integer)
-    Friend Property ServiceStateReader As Func(Of VelratoServiceInstaller.ServiceState)
-    Friend Property ServiceElevatedRunner As Func(Of String, String, Integer)
-    Friend Property MainDeviceMarkReader As Func(Of Boolean)
-    Friend Property MainDeviceKeeper As Action
-    Friend Property BranchOnlyMarkReader As Func(Of Boolean)
-
 #End Region
 
 End Class

@@ -4,25 +4,6 @@ Imports System.Globalization
 Partial Public Class FrmBranchServerSetup
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Friend Property MainDeviceReleaser As Func(Of Boolean)
-    Friend Property ServiceIdentityGranter As Func(Of String, Boolean)
-    Friend Property ServiceReconfigurer As Func(Of Integer)
-    Friend Property CompanyLinkAdopter As Func(Of String, SilaBranchCompanyLinkResult)
-    Friend Property CompanyConnectionReader As Func(Of String)
-    Friend Property ExistingCopyVerdict As SilaBranchBinding.Verdict
-    Friend Property OpenCompanyReader As Func(Of String)
-    Friend Property SessionBranchReader As Func(Of Long)
-    Friend Property RemoteCopyRunner As Func(Of String, SilaBranchLocalProfile, IProgress(Of String), System.Threading.CancellationToken, VelratoBranchRemoteCopyResult)
-    Friend Property CloudCompanyCheck As Func(Of Boolean)
-    Friend Property CloudDeviceRegistrar As Func(Of String, Long, System.Threading.CancellationToken, VelratoBranchCloudDeviceData)
-    Friend Property CloudDeviceRemover As Func(Of String, Boolean)
-    Friend Property ProfileLoader As Func(Of String, SilaBranchLocalProfile)
-    Friend Property ProfileSaver As Action(Of SilaBranchLocalProfile, String)
-    Friend Property ProfileRemover As Action(Of String)
-    Friend Property ModeWriter As Func(Of String, Boolean, Boolean)
-    Friend Property RegistryWriter As Action(Of String, VelratoBranchLocalCopyEntry)
-    Friend Property RegistryRemover As Func(Of String, Integer, Integer)
-
     Friend Property LastResult As SilaBranchSeedResult
     Friend Property LastRemote As VelratoBranchRemoteCopyResult
     Friend Property LastServiceIdentityGranted As Boolean

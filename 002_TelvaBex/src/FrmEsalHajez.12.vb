@@ -4,12 +4,6 @@ Imports DevExpress.XtraEditors.Controls
 Partial Public Class FrmEsalHajez
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property FormType_Number As Object
-    Public Property DocumentType_Sheet As Object
-    Public Property SelectedEsalID As Long
-    Public Property TempTreeID As Long
-    Public Property TempNote As String
-
     Private Sub WelvezoNaqlCity_Click(sender As Object, e As EventArgs) Handles WelvezoNaqlCityName.Click
         ' A click raised by the clear button was already handled in the ButtonClick path.
         ' Consuming it here keeps the search from reopening right after clearing.

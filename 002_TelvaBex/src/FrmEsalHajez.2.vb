@@ -37,9 +37,6 @@ Partial Public Class FrmEsalHajez
         MyBase.OnFormClosed(e)
     End Sub
 
-    Public Property FormType_Number As Object
-    Public Property DocumentType_Sheet As Object
-    Public Property TblEsalNo As Object
     Public Property SelectedEsalID As Long
     Public Property TempTreeID As Long
     Public Property TempAlqema As Decimal
@@ -48,8 +45,6 @@ Partial Public Class FrmEsalHajez
     Public Property TempFatoraID As Long
     Public Property TempFatoraMasrofID As Long
     Public Property TempFatoraType As Long
-    Public Property TempItemID As Object
-    Public Property IsEsalSaved As Object
     Public Property TempCurrID As Long
     Public Property TempCurrName As String
     Public Property TempCurrSarf As Decimal

@@ -4,15 +4,7 @@ Imports DevExpress.XtraEditors
 Partial Public Class FrmEsalHajez
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property FormType_Number As Object
-    Public Property DocumentType_Sheet As Object
-    Public Property TblEsalNo As Object
-    Dim Sheet_EsalHajezCurrID, Sheet_EsalHajezTreeCostID,
-        Sheet_EsalHajezTreeID_ma, Sheet_EsalHajezTreeID_da,
-        Sheet_EsalHajezTreeID_ma2, Sheet_EsalHajezTreeID_da2,
-        Sheet_TreeID_NaqabaNisba, Sheet_TreeID_BaladyNisba,
-        Sheet_TreeID_DriverNisba, Sheet_EsalHajezPrintCopy,
-        Sheet_WelvezoHajezType As Long
+    Dim Sheet_EsalHajezCurrID As Long
 
     ' <summary>DB-free debit side assigned in Sila Fast Save pending mode.</summary>
 
@@ -229,14 +221,6 @@ Partial Public Class FrmEsalHajez
             SelectedEsalID = 0
         End If
     End Sub
-
-    Property TempTreeID As Long
-    Property TempAlqema As Decimal
-    Property TempAlkasm As Decimal
-    Property TempNote As String
-
-
-    Property SelectedEsalID As Long
 
     Private ReadOnly Property FastSaveGate As SilaFastSaveGate
         Get

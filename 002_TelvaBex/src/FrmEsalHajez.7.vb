@@ -4,12 +4,6 @@ Imports ZaldaTor.Core
 Partial Public Class FrmEsalHajez
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property FormType_Number
-
-
-    Public Property DocumentType_Sheet
-    Public Property TempFatoraID As Long
-
     Private Sub BtnDelete_Click(sender As Object, e As EventArgs) Handles BtnDelete.Click
         ' If a fast save is running, the click is replayed later with the same arguments and this
         ' call stops here.

@@ -238,8 +238,4 @@ Partial Public Class FrmEsalHajez
         EsalAlkhasm.Text = OBJ.ToDec(OBJ.ToDec(EsalAlkhasm.Text) * OBJ.ToDec(1), "n3")
     End Sub
 
-    Public Property FormType_Number
-    Public Property DocumentType_Sheet
-    Public Property TempFatoraID As Long
-    Public Property TempFatoraMasrofID As Long
 End Class

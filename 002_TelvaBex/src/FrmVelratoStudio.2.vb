@@ -26,15 +26,6 @@ Partial Public Class FrmVelratoStudio
     Private periodToKey As String = ""
     Private ReadOnly parameterLabels As New Dictionary(Of String, String)(StringComparer.Ordinal)
 
-    Friend WithEvents SendButton As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents StopButton As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents ShareButton As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents RevisionsBox As DevExpress.XtraEditors.ComboBoxEdit
-    Friend WithEvents RunButton As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents SaveButton As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents ExcelButton As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents WhatsAppButton As DevExpress.XtraEditors.SimpleButton
-
     Private Sub New(ByVal factory As Func(Of ISilaStudioBrain), ByVal withoutHost As Boolean)
         ' Set for the whole of InitializeComponent; Finally clears it even if initialization
         ' throws.

@@ -11,16 +11,6 @@ Imports DevExpress.XtraEditors
 Partial Public Class FrmVelratoStudio
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Friend Const BadgeOfficial As String = "تقرير النظام رسمي"
-
-    Friend WithEvents BadgeLabel As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents ReconciliationLabel As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents ResultView As DevExpress.XtraGrid.Views.Grid.GridView
-    Friend WithEvents ChartTypeBox As DevExpress.XtraEditors.ComboBoxEdit
-    Friend WithEvents ChartCategoryBox As DevExpress.XtraEditors.LookUpEdit
-    Friend WithEvents ChartValuesBox As DevExpress.XtraEditors.CheckedComboBoxEdit
-    Friend WithEvents QueryBox As DevExpress.XtraEditors.MemoEdit
-
     ''' <summary>
     ''' Builds a typed copy of the server output. Number columns become Decimal, date columns become
     ''' DateTime and all others become String, so the grid, pivot and chart can rely on the column

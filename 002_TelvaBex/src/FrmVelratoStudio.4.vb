@@ -19,16 +19,6 @@ Partial Public Class FrmVelratoStudio
 
     ' منتقي المعاملات المرن
 
-    Friend WithEvents ResultChart As DevExpress.XtraCharts.ChartControl
-    Friend WithEvents LibrarySearchBox As DevExpress.XtraEditors.TextEdit
-    Friend WithEvents LibrarySourceBox As DevExpress.XtraEditors.ComboBoxEdit
-    Friend WithEvents LibraryGrid As DevExpress.XtraGrid.GridControl
-    Friend WithEvents LibraryView As DevExpress.XtraGrid.Views.Grid.GridView
-    Friend WithEvents LibraryOpenButton As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents FavouriteButton As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents RestoreButton As DevExpress.XtraEditors.SimpleButton
-    Friend WithEvents ReadyView As DevExpress.XtraGrid.Views.Grid.GridView
-
 #End Region
 
 #Region "المخطط البياني"

@@ -4,10 +4,6 @@ Imports System.Text
 Partial Public NotInheritable Class SilaOfflineDeskController
     Implements IDisposable
 
-    '''<summary>نص يظهر عندما يتعثر فتح مستندات الجهاز.</summary>
-    Public Const StoreUnavailableLine As String =
-        "تعذر فتح مستندات هذا الجهاز الآن. أغلق أي نافذة أخرى للعمل دون اتصال وحاول مرة أخرى."
-
     Private ReadOnly _gate As New Object
 
     Private _device As String = String.Empty

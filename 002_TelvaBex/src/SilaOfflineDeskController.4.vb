@@ -3,32 +3,6 @@ Imports Newtonsoft.Json.Linq
 Partial Public NotInheritable Class SilaOfflineDeskController
     Implements IDisposable
 
-    Public Const StoreUnavailableLine As String =
-                 "تعذر فتح مستندات هذا الجهاز الآن. أغلق أي نافذة أخرى للعمل دون اتصال وحاول مرة أخرى.",
-                 StoppedLine As String =
-                 "أوقف المدير هذا الجهاز عن العمل دون اتصال. مستنداتك محفوظة. راجع المدير.",
-                 NoRightLine As String =
-                 "لا تملك صلاحية هذا النوع من المستندات. راجع المدير.",
-                 SavedFormat As String = "حُفظ المستند برقم {0}.",
-                 SaveFailedLine As String =
-                 "تعذر حفظ المستند على هذا الجهاز. حاول مرة أخرى، وإن تكرر فراجع المدير.",
-                 VoidMissingLine As String = "لم يوجد هذا المستند على هذا الجهاز.",
-                 EditLineFormat As String = "تعديل المستند {0}",
-                 EditSentLine As String = "أُرسل المستند. يُعدَّل من سيلا بعد وصوله.",
-                 EditNotMineLine As String = "لا يمكنك تعديل مستند سجّله مستخدم آخر.",
-                 EditVoidedLine As String = "هذا المستند ملغى، فلا يُعدَّل.",
-                 EditCardUsedLine As String =
-                 "هذه البطاقة مذكورة في مستندات سُجّلت بعدها، فلا تُعدَّل هنا. عدّلها من سيلا بعد وصولها.",
-                 CountWaitLine As String =
-                 "تصل مذكرة الجرد إلى الشركة مسودة، ويرحّلها المحاسب من «مركز المزامنة» أو من شاشة مذكرة الجرد.",
-                 CountApproveWaitLine As String =
-                 "تُرحَّل مذكرة الجرد عند وصولها إلى الشركة. وإن لم يكتمل عدّ المخزن هناك بقيت مسودة بانتظار الترحيل.",
-                 CountPartsFormat As String =
-                 "حُفظت المذكرة في {0} أجزاء بالأرقام من {1} إلى {2}، وتجتمع في مذكرة واحدة عند الشركة.",
-                 ShiftHasLaterLine As String = "سُجّلت مستندات بعد هذه الوردية، فلا تُعدَّل ولا تُلغى.",
-                 EditAfterShiftLine As String =
-                 "سُجّل بعد هذا المستند إقفال وردية أو فتحها، فلا يُعدَّل. ألغِه وسجّله من جديد."
-
     ''' <summary>
     ''' The mode checks run in order, and any mode not matched above falls through to the invoice
     ''' body. Store and cash box ids equal to the default are sent as 0.
