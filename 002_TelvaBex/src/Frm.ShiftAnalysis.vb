@@ -388,14 +388,6 @@ Partial Public Class FrmShiftAnalysis
 
     Private Partial Class ShiftCloseTotals
 
-        Public Property OpeningCash As Decimal
-        Public Property OpeningBank As Decimal
-        Public Property OperatingDebit As Decimal
-        Public Property OperatingCredit As Decimal
-        Public Property CashOperatingDebit As Decimal
-        Public Property CashOperatingCredit As Decimal
-        Public Property BankOperatingDebit As Decimal
-        Public Property BankOperatingCredit As Decimal
         Public Property SettlementDelivered As Decimal
         Public Property SettlementReceived As Decimal
         Public Property SettlementRemaining As Decimal

@@ -28,19 +28,7 @@ Partial Public Class FrmBarcodeCreator
         End Try
     End Sub
 
-    Public Property TempBarcode As Object
-    Public Property TempTitel As Object
-    Public Property TempText1 As Object
-    Public Property TempText2 As Object
-    Public Property ISMultiCode As Object
-    Public Property ISMakhzonMelsavel As Object
-    Public Property TempDT As DataTable
-    Public Property TempFatoraID As Object
-    Public Property TempDocumentType_Sheet As Object
-    Public Property Sheet_ShowCysarex As Object
-    Public Property IsHozmaCode As Object
     Public Property HozmaItemID As Long
-    Public Property IDNumberList As List(Of Long)
 
     ''' <summary>
     ''' Package mode hides the single-item barcode controls but keeps the printer selector, because

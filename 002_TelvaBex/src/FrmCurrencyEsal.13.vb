@@ -5,9 +5,6 @@ Imports DevExpress.XtraEditors.Controls
 Partial Public Class FrmCurrencyEsal
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property FormType_Number As Object
-    Public Property DocumentType_Sheet As Object
-
     ''' <summary>
     ''' A delete-button press is marked before it is handled, so that CurrName_Click can consume it
     ''' and not open the search right after the reset. The delete press is handled as the Delete

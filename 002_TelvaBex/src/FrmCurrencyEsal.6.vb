@@ -4,12 +4,6 @@ Imports DevExpress.XtraEditors
 Partial Public Class FrmCurrencyEsal
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property FormType_Number As Object
-    Public Property DocumentType_Sheet As Object
-    Public Property TblEsalNo As Object
-    Public Property IsEsalSaved As Object
-    Private ReadOnly Property FastSaveGate As SilaFastSaveGate
-
     ''' <summary>
     ''' New receipts only. Each check below forces the normal save path; True also requires either
     ''' an account or a pending party on both sides.

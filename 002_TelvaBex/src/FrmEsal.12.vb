@@ -3,18 +3,6 @@ Imports DevExpress.XtraEditors
 Partial Public Class FrmEsal
     Inherits DevExpress.XtraEditors.XtraForm
 
-    ''' <summary>
-    ''' Forms 8 and 12 are receipts, and form 9 is a payment. Other values skip the receipt/payment
-    ''' branches.
-    ''' </summary>
-    Public Property FormType_Number
-    ''' <summary>
-    ''' This value filters TblEsal.DocumentType in every query on this form.
-    ''' </summary>
-    Public Property DocumentType_Sheet
-    Public Property TempFatoraID As Long
-    Public Property TempFatoraMasrofID As Long
-
     '************************************************************************************************************************************************************************
     Private Sub EsalID_KeyDown(sender As Object, e As KeyEventArgs, Optional SkipSetUserHistory As Boolean = False) Handles EsalID.KeyDown
         ' A Nothing e marks a call from code (search, previous, document number), which is treated

@@ -5,9 +5,6 @@ Imports DevExpress.XtraGrid.Views.Grid
 Partial Public Class FrmEsal
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property DocumentType_Sheet As Object
-    Public Property TempGarmetraAmalDocumentType As Long
-
     ' *************************************** DocumentDate_Leave : بداية - تغيير التاريخ *************************************** '
     Private Sub DocumentDate_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles DocumentDate.Leave
         ' History is written only for a saved receipt with a date. A new receipt has ID 0.

@@ -16,7 +16,14 @@ Imports System.Collections.Concurrent
 Partial Public Class FrmEsal
     Inherits DevExpress.XtraEditors.XtraForm
 
+    ''' <summary>
+    ''' Forms 8 and 12 are receipts, and form 9 is a payment. Other values skip the receipt/payment
+    ''' branches.
+    ''' </summary>
     Public Property FormType_Number As Object = 0
+    ''' <summary>
+    ''' This value filters TblEsal.DocumentType in every query on this form.
+    ''' </summary>
     Public Property DocumentType_Sheet As Object = 0
     Public Property TblEsalNo As Object = ""
     Public Property IsHospitalEsal As Boolean = False

@@ -158,11 +158,7 @@ Partial Public Class FrmEsal
         Return True
     End Function
 
-    Public Property FormType_Number As Object
-    Public Property DocumentType_Sheet As Object
-    Public Property TblEsalNo As Object
     Public Property SelectedEsalID As Long
-    Public Property IsHospitalEsal As Boolean
     Public Property SelectedEnterNo As Long
     Public Property TempTreeID As Long
     Public Property TempAlqema As Decimal
@@ -171,8 +167,6 @@ Partial Public Class FrmEsal
     Public Property TempFatoraID As Long
     Public Property TempFatoraMasrofID As Long
     Public Property TempFatoraType As Long
-    Public Property TempItemID As Object
-    Public Property IsEsalSaved As Object
     Public Property TempCurrID As Long
     Public Property TempCurrName As String
     Public Property TempCurrSarf As Decimal

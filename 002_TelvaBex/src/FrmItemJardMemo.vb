@@ -60,11 +60,6 @@ Partial Public Class FrmItemJardMemo
     ''' value: False, 0, 0D or Nothing. Any code that reads one before it is set sees that default.
     ''' </summary>
     Private _referenceRefused As Boolean
-    Private _FormType_Number, _DocumentType_Sheet As Long
-    Private _TblFatoraNo As String
-    Private _SelectedFatoraID As Long
-    Private _InitialStoreID As Long, _InitialStoreName As String
-    Private _InitialTreeCostID As Long, _InitialTreeCostName As String
 
     Private CurrentSessionDeleted As Boolean
     ''' <summary>

@@ -32,7 +32,6 @@ Partial Class FrmScanner
     Friend WithEvents ArchiveStatus As DevExpress.XtraEditors.LabelControl
     Friend WithEvents ArchiveBarManager As DevExpress.XtraBars.BarManager
     Friend WithEvents ArchiveMenu As DevExpress.XtraBars.PopupMenu
-    Friend WithEvents MenuDeleteAll As DevExpress.XtraBars.BarButtonItem
     Friend WithEvents BtnRecordAudio As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents BtnAttachment As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents BtnPaste As DevExpress.XtraEditors.SimpleButton

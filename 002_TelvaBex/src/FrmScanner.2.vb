@@ -8,12 +8,6 @@ Partial Public Class FrmScanner
 
     Friend WithEvents MenuDelete, MenuDeleteAll As DevExpress.XtraBars.BarButtonItem
 
-    Public Property TempDocumentID As Long
-    Public Property TempDocumentType As Long
-    Public Property ArchiveSourceKey As String
-    Public Property TempLblTitel As String
-    Public Property IsDocumentDon As Boolean
-
     Private Function HasSavedRecordContext() As Boolean
         Return archiveStore IsNot Nothing AndAlso
                TempDocumentID > 0 AndAlso

@@ -60,9 +60,7 @@ Partial Public Class FrmScanner
     Private reviewStore As SilaArchiveReviewStore
     Private reviewReady As Boolean
     Private reviewFile As Long
-    Private noteIdentity As Guid
     Private noteReplyId As Guid
-    Private noteOperation As String
     Private noteSequence As Long
     Private noteBusy As Boolean
     Private noteLoadVersion As Integer

@@ -1,8 +1,6 @@
 Partial Public Class FrmShiftAnalysis
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property SelectedShiftID As Long
-
     Private Function GetSummaryData() As DataTable
         Dim ShiftIDDec = OBJ.ToDec(SelectedShiftID, Nothing)
         Dim Khazena = OBJ.ToDec(CurrentKhazenaID, Nothing)

@@ -1,9 +1,6 @@
 Partial Public Class FrmEsal
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property FormType_Number As Object
-    Public Property DocumentType_Sheet As Object
-
     Private Sub BtnNext_Click(sender As Object, e As EventArgs) Handles BtnNext.Click
         ' When DeferWhileFastSaving returns True it has taken a call that reruns this handler, so
         ' nothing else should run now.
