@@ -3,10 +3,6 @@ Imports DevExpress.XtraEditors
 Partial Public Class FrmAlamalyat
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property SelectedAmalyaNo As Long
-    Public Property SelectedEnterNo As Long
-    Public Property DocumentType_Sheet As Object
-
     Private Sub FrmAlamalyat_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim dt As New DataTable
         If DocumentType_Sheet <> 0 Then

@@ -4,8 +4,6 @@ Partial Public Class FrmItem
 
 #Region "ITEMS SAR CHANGE"
 
-    Public Property SelectedItemID As Long
-
     Private Sub AddItemSarNisba_Click(sender As Object, e As EventArgs) Handles AddItemSarNisba.Click
         Dim NisbaSign As String = ""
         If ChangeType.SelectedIndex = 0 Then

@@ -1,9 +1,6 @@
 Partial Public Class FrmItem
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property SelectedItemID As Long
-    Public Property TempItemName As String
-
     Private Sub BtnNext_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnNext.Click
         Try
             ' The filter text is appended right after "Del<>1 " in both queries below, so it must

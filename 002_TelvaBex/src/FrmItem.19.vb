@@ -297,11 +297,4 @@ Partial Public Class FrmItem
         End If
         If oldImage IsNot Nothing Then oldImage.Dispose()
     End Sub
-
-    Private NotInheritable Class ItemMasterEntryContext
-        Public Property Origin As FrmItemMasterEntryOrigin
-        Public Property RequestedSection As UcItemMasterSection
-        Public Property ReturnPage As DevExpress.XtraTab.XtraTabPage
-        Public Property SourceEditor As DevExpress.XtraEditors.BaseEdit
-    End Class
 End Class

@@ -151,7 +151,6 @@ Partial Public Class FrmItem
     End Sub
 
     Public Property SelectedItemID() As Long
-    Public Property TempItemName As String
 
 #Region " Item Master Shared State "
 

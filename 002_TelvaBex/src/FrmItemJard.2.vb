@@ -38,9 +38,6 @@ Partial Public Class FrmItemJard
         MyBase.OnFormClosed(e)
     End Sub
 
-    Public Property FormType_Number As Object
-    Public Property DocumentType_Sheet As Object
-    Public Property TblFatoraNo As Object
     Private Sub FrmItemJard_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         ' Only F1, F10 and F12 are mapped, to the New, Save and Print buttons.
         VelratoDocumentKeys.Press(
@@ -82,7 +79,4 @@ Partial Public Class FrmItemJard
         ' Focus returns to ItemName so the next item can be picked at once.
         ItemName.Select()
     End Sub
-
-    Public Property SelectedFatoraID As Long
-    Public Property SelectedItemID As Long
 End Class

@@ -3,9 +3,6 @@ Imports DevExpress.XtraEditors
 Partial Public Class FrmItemJard
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property DocumentType_Sheet
-    Public Property TblFatoraNo
-
     Private Sub BtnSave_Click(sender As Object, e As EventArgs) Handles BtnSave.Click
 
         ' The permission action depends on whether this is a new document (FatoraID zero) and on

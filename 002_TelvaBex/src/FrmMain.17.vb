@@ -72,6 +72,10 @@ Partial Public Class FrmMain
         End Get
     End Property
 
+    ''' <summary>
+    ''' When true, workspace home and module roots are ignored by the open-screen check, and a
+    ''' branch switch resets the workspace.
+    ''' </summary>
     Public Property UseSilaWorkspace As Boolean
         Get
             Return _useSilaWorkspace

@@ -1,8 +1,6 @@
 Partial Public Class FrmMain
     Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
-    Public Property UseSilaWorkspace As Boolean
-
     Private Sub CaptureWorkspaceRibbonState()
         ' Returns early so that repeated calls keep the first snapshot, which is the ribbon state
         ' from before workspace mode, until a restore clears it.

@@ -4,12 +4,6 @@ Imports DevExpress.XtraPrinting
 Partial Public Class FrmMain
     Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
-    ''' <summary>
-    ''' When true, workspace home and module roots are ignored by the open-screen check, and a
-    ''' branch switch resets the workspace.
-    ''' </summary>
-    Public Property UseSilaWorkspace As Boolean
-
 #Region "Finiancial"
     Private Sub BarProjectHaraka_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles BarProjectHaraka.ItemClick
         If PermissionLicenseAllowed("BarProjectHaraka", True) Then

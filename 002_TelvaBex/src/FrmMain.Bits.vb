@@ -585,13 +585,6 @@ Partial Public Class FrmMain
         Return ReportStudioCommandAvailable()
     End Function
 
-    ''' <summary>
-    ''' These fields are thread-static, so each thread memoizes separately. The memo is active only
-    ''' between Begin and End, and only when CatalogOnce is on.
-    ''' </summary>
-    <ThreadStatic> Private Shared _reportStudioDenialMemoActive As Boolean
-    <ThreadStatic> Private Shared _reportStudioDenialMemoValue As String
-
     Friend Shared Function ReportStudioCommandAvailable() As Boolean
         Return ReportStudioCommandDenial() = String.Empty
     End Function

@@ -8,9 +8,6 @@ Imports DevExpress.XtraGrid.Views.Base
 Partial Public Class FrmRoom
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Private _ReturnedRoomID As Object
-    Private _ReturnedRoomName As Object
-
     Private Sub FrmRoom_KeyDown(sender As Object, e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         VelratoDocumentKeys.Press(e,
             New System.Collections.Generic.Dictionary(Of System.Windows.Forms.Keys, DevExpress.XtraEditors.SimpleButton) From {
@@ -61,22 +58,6 @@ Partial Public Class FrmRoom
         End Try
     End Sub
 
-    Public Property ReturnedRoomID() As Object
-        Get
-            Return _ReturnedRoomID
-        End Get
-        Set(value As Object)
-            _ReturnedRoomID = value
-        End Set
-    End Property
-    Public Property ReturnedRoomName() As Object
-        Get
-            Return _ReturnedRoomName
-        End Get
-        Set(value As Object)
-            _ReturnedRoomName = value
-        End Set
-    End Property
     Function CheckValidation(Container) As Boolean
         Try
             For Each ctrl As Control In Container.Controls

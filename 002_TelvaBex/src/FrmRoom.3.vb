@@ -8,12 +8,6 @@ Partial Public Class FrmRoom
     Inherits DevExpress.XtraEditors.XtraForm
 
 #Region "إختيار الـغرفة من جدول الـغرف"
-    ''' <summary>
-    ''' The caller reads these after the form closes. They are set from the focused grid row on
-    ''' Enter or double-click.
-    ''' </summary>
-    Public Property ReturnedRoomID 'الـرقم المختار
-    Public Property ReturnedRoomName 'الـاسم المختار
 #End Region
 
     '#########################################################################################################

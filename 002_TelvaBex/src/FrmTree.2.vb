@@ -28,13 +28,6 @@ Partial Public Class FrmTree
     Private _cardBalanceActor As Long = -1
     Private _cardBalancePermission As String = ""
 
-    Public Property TempParentTreeID As Long = 0
-
-    Public Property SavedTreeID As Long = 0
-    Public Property ReturnSavedTreeOnSave As Boolean = False
-
-    Public Property EntryLicensePermission As String = String.Empty
-
     Dim countriesTable As New DataTable
     Dim _treeStatusNameText As String = ""
     Dim SkipEvent = False
