@@ -8,8 +8,6 @@ Imports System.Net.Http.Headers
 Partial Public Class FrmArchiveRecord
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property IsDocumentDon As Boolean
-
     ''' <summary>
     ''' Collects the named group and every group beneath it, breadth first: the list grows while it
     ''' is walked, so each added child is then searched for its own children.

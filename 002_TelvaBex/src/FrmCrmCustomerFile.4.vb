@@ -34,40 +34,6 @@ Partial Public Class FrmCrmCustomerFile
             firstLoadDone = True
         End Try
     End Sub
-    Private Async Sub LoadCountersAsync()
-        ' An ID of zero or less means there is no client to count or balance.
-        If service.ID <= 0 Then
-            HideBalance()
-            Return
-        End If
-
-        ' Captured once so both background queries use the same client even if service.ID changes
-        ' meanwhile.
-        Dim clientId = service.ID
-
-        ' عدّاد الأرشيف
-        Dim archiveCount = Await Task.Run(Function() SilaArchiveLauncher.Count(55555555L, clientId, "party"))
-        OnUi(Sub()
-                 ' The form may have closed during the count query.
-                 If Not IsDisposed Then
-
-                     BtnArchive.Text = SilaArchiveLauncher.CaptionWithCount(archiveCount)
-
-                 End If
-             End Sub)
-
-        ' رصيد العميل
-        Try
-
-            ' عدّاد الأرصدة
-            Dim BalanceTable = Await Task.Run(Function() SilaCrmDesktop.FinancialSummary(service, "Party", clientId))
-            OnUi(Sub() ShowBalance(BalanceTable))
-        Catch
-            OnUi(Sub() HideBalance())
-            ' الرصيد هو سند تشغيلي، لا يجب أن يُسقط الملف لو تعذّر احتسابه
-        End Try
-
-    End Sub
     Private Sub ShowNavMenu(sender As Object, location As Point)
         Dim menu As New ContextMenuStrip()
         Dim mi As SilaMenuItem

@@ -8,9 +8,6 @@ Imports DevExpress.XtraSplashScreen
 Partial Public Class FrmDoctorMelsavel
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property Frm_load As Long
-    Public Property Itmid As Long
-
     ''' <summary>
     ''' The plan is attached once and reused on later calls.
     ''' </summary>

@@ -230,7 +230,6 @@ Partial Public Class FrmFinalReport
 
 #End Region
 
-    Public Property Frm_load As Long
     Public Property mezania_type As String
 
     Private Sub Frm_mezania_Load(sender As Object, e As EventArgs) Handles MyBase.Load

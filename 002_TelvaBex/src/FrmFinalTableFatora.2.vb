@@ -4,10 +4,6 @@ Imports DevExpress.Spreadsheet
 Partial Public Class FrmFinalTableFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property DocumentType_Sheet As Long
-    Public Property FatoraID As Long
-    Public Property TreeID As Long ' ID شجرة الحسابات
-
     ''' <summary>
     ''' Reloads the displayed balances when the user's working branch changes, since the figure is
     ''' tied to the branch.

@@ -10,9 +10,6 @@ Imports DevExpress.XtraGrid.Views.Grid
 Partial Public Class FrmFinancialVoucher
     Inherits DevExpress.XtraEditors.XtraForm
 
-    ' قيمة الترتيب لسطر الترويسة في جدول السطور (آخر الجدول دائمًا).
-    Private Const HeaderSeq As Long = Long.MaxValue
-
     ' آخر شرح عام وُزِّع على السطور.
     ' صلاحيات المستخدم على السند.
 

@@ -458,26 +458,19 @@ Partial Public Class FrmFinancialVoucher
         MainAccountEditor.Focus()
     End Sub
 
-    Private Enum PostingMode
-        None
-        SaveDraft
-        Approve
-        CancelReceipt
-    End Enum
-
     ''' <summary>
     ''' For a new voucher, Create is required, and Approve upgrades it to Approve. A pending voucher
-    ''' gets Approve or, with EditDraft, SaveDraft, unless it is locked. An approved voucher only
-    ''' offers CancelReceipt, given Cancel. With no book or a deleted voucher, nothing is offered.
+    ''' gets Approve or, with EditDraft, Save, unless it is locked. An approved voucher only
+    ''' offers Unapprove, given Cancel. With no book or a deleted voucher, nothing is offered.
     ''' </summary>
     Private Function CurrentPostingMode() As PostingMode
         If SelectedSheetId() <= 0 OrElse _isDeleted Then Return PostingMode.None
-        If _txnId <= 0 Then Return If(Rights.Create, If(Rights.Approve, PostingMode.Approve, PostingMode.SaveDraft), PostingMode.None)
+        If _txnId <= 0 Then Return If(Rights.Create, If(Rights.Approve, PostingMode.Approve, PostingMode.Save), PostingMode.None)
         If _isPending Then
             If _isLocked Then Return PostingMode.None
-            Return If(Rights.Approve, PostingMode.Approve, If(Rights.EditDraft, PostingMode.SaveDraft, PostingMode.None))
+            Return If(Rights.Approve, PostingMode.Approve, If(Rights.EditDraft, PostingMode.Save, PostingMode.None))
         End If
-        Return If(Rights.Cancel, PostingMode.CancelReceipt, PostingMode.None)
+        Return If(Rights.Cancel, PostingMode.Unapprove, PostingMode.None)
     End Function
 
     Private Function SaveActionWord() As String

@@ -3,7 +3,6 @@ Partial Public Class FrmFiscalYearClosingWizard
 
     ' ملخص 
 
-    Public Property InitialMode As SilaFiscalYearClosingMode
     Public Property InitialPeriodID As Long
 
     Private Sub FrmFiscalYearClosingWizard_Load(sender As Object, e As EventArgs) Handles MyBase.Load

@@ -4,9 +4,6 @@ Imports DevExpress.XtraGrid.Columns
 Partial Public Class FrmHarakatAmalyat
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property Frm_load As Int64
-    Public Property Itmid As Int64
-
     ''' <summary>
     ''' Attaches the plan on first call and caches it, so later calls reuse the same plan instead of
     ''' attaching it to GridView1 again.

@@ -4,8 +4,6 @@ Imports DevExpress.XtraGrid.Columns
 Partial Public Class FrmHarakatEsteqbal
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property Frm_load As Long
-
     ''' <summary>
     ''' The pay channel column has to exist before ColumnPlan runs, because HospitalColumnOrder only
     ''' includes it when GridView1 already holds it. The shell is built first so the rest of the

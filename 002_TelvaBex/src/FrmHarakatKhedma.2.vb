@@ -6,9 +6,6 @@ Imports DevExpress.XtraSplashScreen
 Partial Public Class FrmHarakatKhedma
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property Frm_load As Long
-    Public Property Itmid As Long
-
     Private Function ColumnPlan() As VelratoReportColumnPlan
         ' The plan is built once and reused. ColumnLayoutVersion is handed to it with the default
         ' order, old-layout defaults and print weights.

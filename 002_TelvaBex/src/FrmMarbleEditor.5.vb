@@ -594,10 +594,6 @@ Partial Public Class FrmMarbleEditor
 
     Public Property NetServiceAmountPreview As Func(Of VelratoMarbleOperationDraft, Decimal)
 
-    Public Property BaseCurrencyName As String
-
-    Public Property DocumentExchangeRate As Decimal
-
     Public Property IsReturnDocument As Boolean
 
     Public ReadOnly Property ResultDraft As VelratoMarbleGroupDraft

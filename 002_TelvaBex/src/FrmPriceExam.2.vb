@@ -3,8 +3,6 @@ Imports DevExpress.XtraEditors
 Partial Public Class FrmPriceExam
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property Frm_load As Long
-
     Sub Fill_exam()
         Try
 

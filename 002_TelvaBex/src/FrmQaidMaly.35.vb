@@ -5,10 +5,6 @@ Imports DevExpress.XtraEditors
 Partial Public Class FrmQaidMaly
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property BarQaidTaswya As Boolean
-    Public Property BarQaidTaswya_Type As String
-
-
     ''' <summary>
     ''' يكمل حفظ مقترح القيد الافتتاحي المحضر.
     ''' </summary>

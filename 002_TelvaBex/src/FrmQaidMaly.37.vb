@@ -5,8 +5,6 @@ Imports DevExpress.XtraEditors
 Partial Public Class FrmQaidMaly
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property DocumentType_Sheet As Object
-
     Private Function QaidSaveLegacyExistingRow(ByVal lineID As Long) As VelratoQaidLineSaveResult
         ' Any pending reload code blocks every line save until the entry is reloaded, so nothing
         ' is written over a state the form no longer knows.

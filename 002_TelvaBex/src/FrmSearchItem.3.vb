@@ -78,8 +78,6 @@ Partial Public Class FrmSearchItem
 
         Return " AND a.ItemID IN(" & String.Join(",", itemIds.[Select](Function(value) value.ToString(CultureInfo.InvariantCulture))) & ") "
     End Function
-    Public Property MedicalRequestMode As Boolean
-    Public Property HideFinancialValues As Boolean
     Private ReadOnly Property MedicalPricesRestricted As Boolean
         Get
             Return Me.MedicalRequestMode AndAlso (Me.HideFinancialValues OrElse MedicalFinancialVisibility.IsDoctorUser())

@@ -3,8 +3,6 @@ Imports DevExpress.XtraEditors
 Partial Public Class FrmShiftAnalysis
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property SelectedShiftID As Long
-
     Private Sub BtnRefresh_Click(sender As Object, e As EventArgs)
         ' Rebuild first when flagged, so the selection is resolved against the current list.
         If ShiftSelectorNeedsReload Then PopulateShiftSelector()

@@ -9,9 +9,6 @@ Imports SilaSysObj
 Partial Public Class FrmSick
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Property Frm_load As Long
-    Property SelectedSickNo As Long
-
     Private Function IsFormUnavailable() As Boolean
         Return Me.IsDisposed OrElse Me.Disposing
     End Function

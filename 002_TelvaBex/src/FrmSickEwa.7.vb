@@ -4,8 +4,6 @@ Imports DevExpress.XtraReports.UI
 Partial Public Class FrmSickEwa
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property SelectedEnterNo As Long
-
     ' ===============================================================================================
     Private Sub btn_esal_qabd_Click(sender As Object, e As EventArgs) Handles btn_esal_qabd.Click
         If IsNothing(UserDr) = False Then

@@ -5,8 +5,6 @@ Imports System.Drawing.Printing
 Partial Public Class FrmSickFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property MedicalOrderMode As Boolean
-
     Private Sub BtnPrint_lab_result_MouseDown(sender As Object, e As MouseEventArgs) Handles BtnPrint_lab_result.MouseDown
         ' In medical order mode, printing is disabled.
         If MedicalOrderMode Then Exit Sub

@@ -18,9 +18,6 @@ Partial Public Class FrmSilaSyncCenter
     ' فالدُفعة الثانية أثناء جريان الأولى تُتجاهل لا تتداخل
     ' سببُ إعادة كل دُفعة يُقال لوحة البيانات من إعادةٍ إلى أخرى
 
-    ''' <summary>طلب يُختار محوره عند فتح النافذة من إشعار: يظهر حتى لو خرج من الفترة الافتراضية</summary>
-    Public Property PreselectRequestID As Guid
-
     Friend Sub BindBranches(table As DataTable)
         ' A null table is replaced with SilaBranchStatus.EmptyTable() rather than binding Nothing.
         BindGrid(BranchesGrid, BranchesView, If(table, SilaBranchStatus.EmptyTable()))

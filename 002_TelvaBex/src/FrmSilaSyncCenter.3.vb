@@ -9,12 +9,6 @@ Partial Public Class FrmSilaSyncCenter
 
     'Required by the Windows Form Designer
 
-    ''' <summary>
-    ''' طلب يُظلَّل ويُختار تلقائياً عند فتح المركز من نتيجة إرسال تعني أن الوثيقة
-    ''' موجودة في قائمة الانتظار (مرفوضة تنتظر إصلاحاً أو معلّقة باعتمادها).
-    ''' </summary>
-    Public Property PreselectRequestID As Guid
-
     ''' <summary>سؤال تأكيد متعدّد للعمليات المجدولة: عدد الوثائق + الملاحظات التي تُقبل.</summary>
     Friend Shared Function BatchQuestion(targets As List(Of DataRow)) As String
         Dim q As String = "سيُعتمد " & DocumentsPhrase(targets.Count) & "."

@@ -71,6 +71,10 @@ Partial Public Class FrmSilaSyncCenter
         InitializeComponent()
     End Sub
 
+    ''' <summary>
+    ''' طلب يُظلَّل ويُختار تلقائياً عند فتح المركز من نتيجة إرسال تعني أن الوثيقة
+    ''' موجودة في قائمة الانتظار (مرفوضة تنتظر إصلاحاً أو معلّقة باعتمادها).
+    ''' </summary>
     Public Property PreselectRequestID As Guid = Guid.Empty
 
     ''' <summary>

@@ -7,8 +7,6 @@ Imports DevExpress.XtraTab
 Partial Public Class FrmSystemAlertsCenter
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property InitialAlertKind As String
-
     Public Sub ApplyExternalAlertKind(ByVal alertKind As String)
         InitialAlertKind = If(alertKind, "")
         ' Before PrepareFilters has filled the list, the kind is only stored, and PrepareFilters

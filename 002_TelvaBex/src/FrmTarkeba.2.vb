@@ -36,16 +36,6 @@ Partial Public Class FrmTarkeba
         MontajName.Select()
     End Sub
 
-    Dim _Frm_load As Long
-    Public Property Frm_load() As Long
-        Get
-            Return _Frm_load
-        End Get
-        Set(value As Long)
-            _Frm_load = value
-        End Set
-    End Property
-
     Private Sub InitializeTemplateExpenseButton()
         If _templateExpenseButton IsNot Nothing Then Return
         _templateExpenseButton = BtnTemplateExpenseLines

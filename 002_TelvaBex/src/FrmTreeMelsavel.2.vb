@@ -4,8 +4,6 @@ Imports DevExpress.XtraGrid.Views.Base
 Partial Public Class FrmTreeMelsavel
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Public Property SelectedTreeID As Object
-
     Private Const BalanceLayoutVersion As String = "S-C1487"
 
     ''' <summary>
