@@ -138,14 +138,6 @@ Partial Public Class FrmTreeHaraka
     Private _shell As SilaReportShellBinder
 
     ''' <summary>
-    ''' Typed as Object, so any arithmetic or comparison on these values is late-bound and compiles
-    ''' only with Option Strict Off. They also start as Nothing rather than zero.
-    ''' </summary>
-    Dim SumDa As Object
-    Dim SumMelsavel As Object
-    Dim TreeMelsavelBtween As Object
-    Dim TreeMelsavelBefore As Object
-    ''' <summary>
     ''' Unlike the designer columns above, this field is neither Friend nor WithEvents. A
     ''' class-level Dim in a class is Private, and no Handles clause can bind to this column, so any
     ''' handler for it has to be attached with AddHandler.

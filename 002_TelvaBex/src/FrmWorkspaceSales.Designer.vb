@@ -63,7 +63,6 @@ Partial Class FrmWorkspaceSales
     Private _ordersCancellation As System.Threading.CancellationTokenSource
     Private _ordersTabShown As Boolean
     Private _ordersSnapshot As SilaWorkspaceModuleDashboardSnapshot
-    Friend WithEvents _ordersDashboard As UcWorkspaceModuleDashboard
     Private Const MyWorkStaleSeconds As Integer = 60
     Private _myWorkCancellation As System.Threading.CancellationTokenSource
     Private _myWorkVersion As Integer

@@ -8,11 +8,6 @@ Imports ZaldaTor.Core
 Partial Public Class FrmZaldaTorClient
     Inherits XtraForm
 
-    Private Const SupportVoiceStopIconSvg As String =
-        "<svg xmlns='http://www.w3.org/2000/svg' viewBox='0 0 32 32'>" &
-        "<rect x='7' y='7' width='18' height='18' rx='2' fill='#D11C1C'/>" &
-        "</svg>"
-
     Private _selectedStatus As String = String.Empty
     Private ReadOnly _initialLandingPolicy As New ZaldaTorInitialLandingPolicy()
     Private ReadOnly _stagedAttachments As New List(Of ZaldaTorPendingAttachment)()

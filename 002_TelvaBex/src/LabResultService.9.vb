@@ -5,16 +5,6 @@ Imports System.Data.SqlClient, System.Globalization
 Partial Public NotInheritable Class LabResultService
 
     ''' <summary>
-    ''' {0} is the report alias and {1} the field-key expression. A line counts as approved either
-    ''' by its own line approval or by a report-level approval with Origin 'Upgrade'. When both
-    ''' exist, the one with the later ApprovedAt wins.
-    ''' </summary>
-    Private Const LineApprovalSql As String = "SELECT TOP(1) x.ApprovedAt,x.ApprovedBy,x.Origin FROM (" &
-        "SELECT l.ApprovedAt,l.ApprovedBy,l.Origin FROM dbo.TblLabResultLineApproval l WHERE l.ReportID={0}.IDNumber AND l.FieldKey={1} AND l.RevokedAt IS NULL AND l.Del=0 " &
-        "UNION ALL SELECT u.ApprovedAt,u.ApprovedBy,u.Origin FROM dbo.TblLabResultApproval u WHERE u.ReportID={0}.IDNumber AND u.Origin=N'Upgrade' AND u.RevokedAt IS NULL AND u.Del=0" &
-        ") x ORDER BY x.ApprovedAt DESC"
-
-    ''' <summary>
     ''' Returns the non-draft revisions of the caller's service, newest first. The gate and the
     ''' authorization use the stored context, not the one passed in.
     ''' </summary>

@@ -145,7 +145,6 @@ Partial Public NotInheritable Class SilaBranchOutbox
 
 #Region "Document-edit capture family"
 
-    Friend Const EditKeyBase As Long = 1000000000000000L
     Public Const ReasonNotAtCompany As String = "NOT_AT_COMPANY"
 
     Friend Shared Function EditKeyOf(family As Char, headerKey As Long) As Long

@@ -4,7 +4,7 @@ Imports System.Globalization
 Imports System.Text
 
 Partial Public Class SilaDataAccess
-    Inherits PrivaFen.MainLibalary.OsamaLibalary
+    Inherits PrivaFen.MainLibalary.EvnolorLibalary
 
     ' Caches generated UPDATE commands for the exceptional opaque-query legacy path.
     Private ReadOnly LegacyUpdateCommandCache As Dictionary(Of String, SqlCommand)

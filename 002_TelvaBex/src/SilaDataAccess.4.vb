@@ -28,7 +28,7 @@ Imports ExcelDataReader
 Imports System.Web.UI
 
 Partial Public Class SilaDataAccess
-    Inherits PrivaFen.MainLibalary.OsamaLibalary
+    Inherits PrivaFen.MainLibalary.EvnolorLibalary
 Private Function ExecutePermissionUserWrite(container As System.Windows.Forms.Control, company As SilaPermissionCompanyEditStamp, expected As SilaPermissionUserEditStamp, primaryRole As SilaPermissionRoleEditStamp, actorUserNo As Long, deleteUser As Boolean) As SilaPermissionUserWriteResult
         Dim result As New SilaPermissionUserWriteResult With {.UserNo = If(expected Is Nothing, 0, expected.UserNo)}
         Dim mutationAttempted = False

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 
 Partial Public Class SilaDataAccess
-    Inherits PrivaFen.MainLibalary.OsamaLibalary
+    Inherits PrivaFen.MainLibalary.EvnolorLibalary
 
     Friend Shared Function AppendLegacyInsert(command As SqlCommand,
                                               quotedTable As String,

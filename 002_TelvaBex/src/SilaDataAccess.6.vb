@@ -3,7 +3,7 @@ Imports PrivaFen
 Imports ZaldaTor.Core
 
 Partial Public Class SilaDataAccess
-    Inherits PrivaFen.MainLibalary.OsamaLibalary
+    Inherits PrivaFen.MainLibalary.EvnolorLibalary
 
     Private NotInheritable Class InvoiceJournalFields
         Public Legacy As String

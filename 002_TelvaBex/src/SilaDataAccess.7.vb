@@ -193,16 +193,6 @@ Partial Public Class SilaDataAccess
                  End Sub)
     End Sub
 
-    Private Shared Function ItemRatiosCommandText(loadExistingRows As Boolean) As String
-        If loadExistingRows Then
-            Return ItemRatiosProcedureSql & ItemRatiosExistingSql
-        End If
-
-        Return "DECLARE @FatoraID bigint=@invoice, @DocumentType bigint=@sheet; " &
-               ItemRatiosSchemaSql &
-               "SELECT TOP(0) * FROM dbo.TblFatoraNisba;"
-    End Function
-
     Public Function GetItemRatiosRefreshForInvoice(connectionString As String, InvoiceID As Long, sheetID As Long) As VelratoInvoiceItemRatioRefreshResult
         Return GetItemRatiosRefreshForInvoice(connectionString, InvoiceID, sheetID, True)
     End Function
@@ -500,34 +490,6 @@ Partial Public Class SilaDataAccess
 
         Return result
     End Function
-
-    Public Function GetDataTable(sql As String) As DataTable
-        Dim result As DataTable = Nothing
-        Dim sg1 As New EvnolorLibalary
-        Dim currentCulture = System.Threading.Thread.CurrentThread.CurrentCulture
-        Dim currentUiCulture = System.Threading.Thread.CurrentThread.CurrentUICulture
-        ' Timing covers the culture switch and the query. Only successful calls are traced,
-        ' because an exception skips the trace call.
-        Dim sw = Stopwatch.StartNew()
-
-        Try
-            System.Threading.Thread.CurrentThread.CurrentCulture = CulterInfo
-            System.Threading.Thread.CurrentThread.CurrentUICulture = CulterUIInfo
-            sg1.SQLconn.ConnectionString = SQLconn.ConnectionString
-            result = sg1.GetDataTable(sql)
-            If sw IsNot Nothing Then
-                sw.Stop()
-                ' A Nothing result is logged with a row count of 0.
-                SilaWorkspacePerformanceTrace.WriteSlowSqlIfSlow("SilaDataAccess", sw.ElapsedMilliseconds, If(result Is Nothing, 0, result.Rows.Count), sql)
-            End If
-        Finally
-            sg1.SQLconn.Dispose()
-            System.Threading.Thread.CurrentThread.CurrentCulture = currentCulture
-            System.Threading.Thread.CurrentThread.CurrentUICulture = currentUiCulture
-        End Try
-
-        Return result
-    End Function
     Public Function CheckRecordExist(sql As String) As Boolean
         Dim result As Boolean = False
         Dim sg1 As New EvnolorLibalary
@@ -544,32 +506,6 @@ Partial Public Class SilaDataAccess
                 sw.Stop()
                 ' The existence result is logged as a count of 1 or 0.
                 SilaWorkspacePerformanceTrace.WriteSlowSqlIfSlow("SilaDataAccess", sw.ElapsedMilliseconds, If(result, 1, 0), sql)
-            End If
-        Finally
-            sg1.SQLconn.Dispose()
-            System.Threading.Thread.CurrentThread.CurrentCulture = currentCulture
-            System.Threading.Thread.CurrentThread.CurrentUICulture = currentUiCulture
-        End Try
-
-        Return result
-    End Function
-
-    Public Function GetValue(sql As String, kolun As String) As String
-        Dim result As String = ""
-        Dim sg1 As New EvnolorLibalary
-        Dim currentCulture = System.Threading.Thread.CurrentThread.CurrentCulture
-        Dim currentUiCulture = System.Threading.Thread.CurrentThread.CurrentUICulture
-        Dim sw = Stopwatch.StartNew()
-
-        Try
-            System.Threading.Thread.CurrentThread.CurrentCulture = CulterInfo
-            System.Threading.Thread.CurrentThread.CurrentUICulture = CulterUIInfo
-            sg1.SQLconn.ConnectionString = SQLconn.ConnectionString
-            result = sg1.GetValue(sql, kolun)
-            If sw IsNot Nothing Then
-                sw.Stop()
-                ' A non-empty value is logged as one row, and an empty one as zero.
-                SilaWorkspacePerformanceTrace.WriteSlowSqlIfSlow("SilaDataAccess", sw.ElapsedMilliseconds, If(String.IsNullOrEmpty(result), 0, 1), sql)
             End If
         Finally
             sg1.SQLconn.Dispose()

@@ -13,7 +13,7 @@ Imports ZaldaTor.Core.DataAccess
 Imports ZaldaTor.Core.Models
 
 Partial Public Class SilaDataAccess
-    Inherits PrivaFen.MainLibalary.OsamaLibalary
+    Inherits PrivaFen.MainLibalary.EvnolorLibalary
     Public Enum InvoiceJournalLegRole As Byte
         Normal = 0
         SettlementCredit = 1
@@ -192,7 +192,7 @@ Friend NotInheritable Class SilaInvoiceLineEntrySession
 End Class
 
 Partial Public Class SilaDataAccess
-    Inherits PrivaFen.MainLibalary.OsamaLibalary
+    Inherits PrivaFen.MainLibalary.EvnolorLibalary
 
     Partial Friend NotInheritable Class ccr
         Public acfk As SilaInvoiceLineEntrySession

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports PrivaFen.MainLibalary
 
 Partial Public Class SilaDataAccess
-    Inherits OsamaLibalary
+    Inherits EvnolorLibalary
 
     ''' <summary>
     ''' The batch and the next three lists are parallel. Entry i of the roles, pair keys and cost

@@ -2,12 +2,6 @@ Option Strict On
 
 Partial Public NotInheritable Class SilaItemJardMemoService
 
-    Private Const StoreBookBalanceSql As String = _
-        "SELECT ISNULL((SELECT TOP(1) StoreMelsavel FROM dbo.TblStoreItem WITH (UPDLOCK,HOLDLOCK) WHERE ItemID=@item_id AND StoreID=@store_id),0)"
-
-    Private Const SlahiaBookBalanceSql As String = _
-        "SELECT ISNULL(SUM(ISNULL(SlahiaMelsavel,0)),0) FROM dbo.TblSlahiaDate WITH (UPDLOCK,HOLDLOCK) WHERE ItemID=@item_id AND StoreID=@store_id AND SlahiaDate=@slahia_date"
-
     ''' <summary>
     ''' Runs every check inside the caller's transaction and throws on the first one that fails. The
     ''' reads use UPDLOCK,HOLDLOCK, so every row and range checked stays locked until the
@@ -272,28 +266,6 @@ WHERE m.JardSessionID<>@session_id AND ISNULL(m.Del,0)<>1 AND ISNULL(l.Del,0)<>1
             Return Convert.ToInt64(SafeDec(cmd.ExecuteScalar()))
         End Using
     End Function
-
-    Private Const RecalculateLineSql As String = "
-UPDATE dbo.TblItemJardMemoLine
-SET MovementAfterCount=@movement_after_count,
-    RolledPhysicalKmia=@rolled_physical,
-    Ajez=@ajez,
-    Zyada=@zyada,
-    AljardQema=@aljard_qema,
-    KmiaType=@kmia_type,
-    CalcVersion=3,
-    ChangedFromBookKmia=@changed,
-    BalanceRefreshCount=ISNULL(BalanceRefreshCount,0)+CASE WHEN @refresh_increment=1 THEN 1 ELSE 0 END,
-    LastBalanceCheckUser=@edit_user,
-    LastBalanceCheckDate=@edit_date,
-    LastBalanceCheckTime=@edit_time,
-    LastRollForwardUser=@edit_user,
-    LastRollForwardDate=@edit_date,
-    LastRollForwardTime=@edit_time,
-    EditUser=@edit_user,
-    EditDate=@edit_date,
-    EditTime=@edit_time
-WHERE JardSessionLineID=@line_id"
 
     Private Shared Sub RecalculateLine(con As SqlClient.SqlConnection,
                                 tx As SqlClient.SqlTransaction,

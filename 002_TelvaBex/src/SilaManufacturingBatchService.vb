@@ -6,7 +6,6 @@ Imports System.Text
 Imports System.Text.Json
 
 Partial Public NotInheritable Class SilaManufacturingBatchService
-    <ThreadStatic> Private Shared _callerTransaction As SqlTransaction
 
     ''' <summary>
     ''' Only shared members are used; no instances are created.

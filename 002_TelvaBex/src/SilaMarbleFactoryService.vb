@@ -8,8 +8,6 @@ Partial Public NotInheritable Class SilaMarbleFactoryService
     Private Const CloneChunk As Integer = 400
     Private Const CutReadySql As String = "SELECT CASE WHEN OBJECT_ID(N'dbo.TblMarbleCutWage',N'U') IS NOT NULL AND COL_LENGTH(N'dbo.TblMarbleService',N'Category') IS NOT NULL AND COL_LENGTH(N'dbo.TblMarbleOperation',N'Category') IS NOT NULL AND COL_LENGTH(N'dbo.TblItemNisba',N'NisbaKind') IS NOT NULL THEN 1 ELSE 0 END"
     Private Const CutUnitReadySql As String = "SELECT CASE WHEN COL_LENGTH(N'dbo.TblMarbleCutWage',N'WageUnit') IS NOT NULL AND COL_LENGTH(N'dbo.TblItemNisba',N'CutUnit') IS NOT NULL THEN 1 ELSE 0 END"
-    Private Const SketchReadySql As String =
-        "SELECT CASE WHEN COL_LENGTH(N'dbo.TblMarbleOperation',N'SketchMarkup') IS NOT NULL AND COL_LENGTH(N'dbo.TblMarbleGroup',N'SketchMarkup') IS NOT NULL THEN 1 ELSE 0 END"
     ''' <summary>
     ''' A missing setting row or a NULL flag counts as 0, so the batch throws 51001 unless the
     ''' first row has SystemEdit_Marble = 1.

@@ -6,36 +6,6 @@ Imports System.Text.RegularExpressions
 
 Partial Public NotInheritable Class SilaScopedAccountBalance
 
-    Friend Const LegacyOpeningFrom As String = " FROM dbo.TblFiscalYearDatabaseState d WITH(HOLDLOCK) " &
-        "JOIN dbo.TblFiscalYearRollover r WITH(HOLDLOCK) ON r.RolloverID=d.RolloverID " &
-        "JOIN dbo.TblFiscalYearRolloverBalance b WITH(HOLDLOCK) ON b.RolloverID=r.RolloverID "
-
-    ''' <summary>
-    ''' The COL_LENGTH checks and dynamic SQL let older databases without these columns run the
-    ''' batch, with both flags left at 0. Privacy counts only for connections marked through the
-    ''' application name or session context. When branches are on, two more result sets follow: live
-    ''' branches, then the user's home branch together with the user's assigned branches.
-    ''' </summary>
-    Private Const BranchSnapshotSql As String = "DECLARE @enabled bit=0,@privacy bit=0; " &
-        "IF COL_LENGTH(N'dbo.TblProgSetting',N'UseBranches') IS NOT NULL " &
-        "EXEC sys.sp_executesql N'SELECT TOP(1) @flag=CONVERT(bit,ISNULL(UseBranches,0)) FROM dbo.TblProgSetting WITH(HOLDLOCK) " &
-        "WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber',N'@flag bit OUTPUT',@enabled OUTPUT; " &
-        "IF COL_LENGTH(N'dbo.TblProgSetting',N'DocumentClassificationEnabled') IS NOT NULL " &
-        "EXEC sys.sp_executesql N'SELECT TOP(1) @flag=CONVERT(bit,ISNULL(DocumentClassificationEnabled,0)) FROM dbo.TblProgSetting WITH(HOLDLOCK) " &
-        "WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber',N'@flag bit OUTPUT',@privacy OUTPUT; " &
-        "IF @privacy=1 AND NOT (LEFT(APP_NAME(),13)=N'SilaPrivacy1|' OR SESSION_CONTEXT(N'sila_privacy_session') IS NOT NULL " &
-        "OR SESSION_CONTEXT(N'sila_web_session') IS NOT NULL) SET @privacy=0; " &
-        "IF NOT EXISTS(SELECT 1 FROM dbo.TblProgSetting WITH(HOLDLOCK) WHERE ISNULL(ProgGroupNo,0)=0) " &
-        "THROW 51690,N'تعذر قراءة إعداد الشركة.',1; " &
-        "SELECT @enabled Enabled,@privacy PrivacyEnabled; " &
-        "IF @enabled=1 BEGIN " &
-        "SELECT BranchID,ISNULL(BranchName,N'') BranchName,CONVERT(bit,ISNULL(IsMainBranch,0)) IsMainBranch," &
-        "CONVERT(bit,ISNULL(HideBranch,0)) HideBranch FROM dbo.TblBranch WITH(HOLDLOCK) WHERE Del=0 ORDER BY BranchID; " &
-        "SELECT ISNULL(BranchID,0) BranchID FROM dbo.TblUser WITH(HOLDLOCK) WHERE UserNo=@actor " &
-        "UNION SELECT ub.BranchID FROM dbo.TblUserBranch ub WITH(HOLDLOCK) " &
-        "JOIN dbo.TblBranch b WITH(HOLDLOCK) ON b.BranchID=ub.BranchID AND b.Del=0 " &
-        "WHERE ub.UserNo=@actor AND ub.Del=0 ORDER BY BranchID; END;"
-
     Private Shared Function LegacyOpeningGuardSql(request As SilaScopedAccountBalanceRequest,
                                                   command As SqlCommand,
                                                   allCurrencies As Boolean) As String

@@ -2,7 +2,6 @@ Imports System.Data.SqlClient
 
 Partial Public NotInheritable Class SilaScopedAccountBalance
     Friend Const LegacyOpeningTables As String = "OBJECT_ID(N'dbo.TblFiscalYearRollover',N'U') IS NOT NULL AND OBJECT_ID(N'dbo.TblFiscalYearRolloverBalance',N'U') IS NOT NULL AND OBJECT_ID(N'dbo.TblFiscalYearDatabaseState',N'U') IS NOT NULL AND COL_LENGTH(N'dbo.TblFiscalYearRollover',N'OpeningModeCode') IS NOT NULL"
-    Friend Const LegacyOpeningFrom As String = " FROM dbo.TblFiscalYearDatabaseState d WITH(HOLDLOCK) JOIN dbo.TblFiscalYearRollover r WITH(HOLDLOCK) ON r.RolloverID=d.RolloverID JOIN dbo.TblFiscalYearRolloverBalance b WITH(HOLDLOCK) ON b.RolloverID=r.RolloverID "
     Friend Const LegacyOpeningParameters As String = "@inScope bit,@cost bigint,@from datetime2,@until datetime2"
     Friend Const LegacyOpeningArguments As String = "@inScope=@openingInScope,@cost=@openingCost,@from=@openingFrom,@until=@openingTo"
     ''' <summary>
