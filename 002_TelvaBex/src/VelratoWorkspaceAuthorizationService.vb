@@ -1,6 +1,6 @@
 Imports System.Globalization
 
-Public NotInheritable Class VelratoWorkspaceAuthorizationService
+Partial Public NotInheritable Class VelratoWorkspaceAuthorizationService
 
     ''' <summary>
     ''' All members are shared, so no instances are created.

@@ -1,6 +1,6 @@
 Imports System.Threading
 
-Public NotInheritable Class VelratoWorkspaceDateRange
+Partial Public NotInheritable Class VelratoWorkspaceDateRange
     Public Property FromDate As Date
 
     Public Property ToDate As Date

@@ -59,7 +59,7 @@ Public NotInheritable Class VelratoWorkspaceMetric
     End Property
 End Class
 
-Public NotInheritable Class VelratoWorkspaceDashboardSnapshot
+Partial Public NotInheritable Class VelratoWorkspaceDashboardSnapshot
     ''' <summary>
     ''' Collections and tables start empty rather than Nothing, so readers can enumerate them
     ''' without null checks unless a caller replaces them.

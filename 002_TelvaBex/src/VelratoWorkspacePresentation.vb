@@ -69,24 +69,12 @@ Public Enum VelratoWorkspaceModuleChartKind
     Gantt
 End Enum
 
-Public NotInheritable Class VelratoWorkspaceAuthorizationService
-    Private Sub New()
-    End Sub
-
+Partial Public NotInheritable Class VelratoWorkspaceAuthorizationService
     Public Shared ReadOnly Property CurrentScopeFingerprint() As String
         Get
             Return VelratoPermissionEvaluator.ScopeFingerprint()
         End Get
     End Property
-
-    Public Shared Function CurrentScopeIdentity() As String
-        Dim userId = CLng(OBJ.ToDec(User))
-        ' The role id is included only when the user id is 0. Otherwise it is written as 0.
-        ' Example: user 12 gives "U12|R0|" followed by the role name.
-        Dim roleId = If(userId = 0, CLng(VelratoCurrentSession.RoleId), 0L)
-        Return "U" & userId.ToString(CultureInfo.InvariantCulture) & "|R" &
-               roleId.ToString(CultureInfo.InvariantCulture) & "|" & VelratoCurrentSession.RoleName
-    End Function
 
     Public Shared Function IsSystemAdministratorContext(Optional userId As Long = 0) As Boolean
         Return VelratoPermissionEvaluator.CurrentIsSystemAdministrator(userId)
@@ -94,14 +82,6 @@ Public NotInheritable Class VelratoWorkspaceAuthorizationService
 
     Public Shared Function CanCurrentUserStartResource(resourceKey As String) As Boolean
         Return VelratoPermissionEvaluator.HasCurrentResourceAccess(resourceKey)
-    End Function
-
-    Public Shared Function CanCurrentUserViewAmounts() As Boolean
-        Return VelratoFinancialVisibilityService.CanCurrentUserViewAmounts()
-    End Function
-
-    Public Shared Function RoleGroupNumbersSql(userId As Long, Optional groupExpression As String = "GroupNo") As String
-        Return VelratoBusinessUnitAccess.GroupNumberSetSql(userId, groupExpression)
     End Function
 End Class
 
@@ -218,7 +198,7 @@ Public Class VelratoWorkspaceGridColumnDefinition
     End Function
 End Class
 
-Public Class VelratoWorkspaceDateRange
+Partial Public Class VelratoWorkspaceDateRange
     Public Property StartDate() As Date
     Public Property EndDate() As Date
 End Class
@@ -495,43 +475,6 @@ Public Class VelratoWorkspaceDashboardContext
     Public Property RequestToken() As Long
 End Class
 
-Public Class VelratoWorkspaceMetric
-    Public Property Key() As String = String.Empty
-    Public Property Caption() As String = String.Empty
-    Public Property Value() As Decimal
-    Public Property Kind() As VelratoWorkspaceMetricKind
-    Public Property Scope() As String = "CurrentPeriod"
-    Public Property Unit() As String = String.Empty
-    Public Property Sensitive() As Boolean
-    Public Property Availability() As VelratoWorkspaceMetricAvailability = VelratoWorkspaceMetricAvailability.Available
-    Public Property PreviousValue() As Decimal
-    Public Property ChangeValue() As Decimal
-    Public Property ChangePercent() As Decimal
-    Public Property HasComparison() As Boolean
-    Public Property DrilldownKey() As String = String.Empty
-    Public Property DrilldownValue() As String = String.Empty
-    Public Property SourceExpression() As String = String.Empty
-    Public Property Grain() As String = String.Empty
-
-    ''' <summary>
-    ''' Only Available metrics are shown. NoPermission, NotMapped and RuntimeError all hide the
-    ''' card.
-    ''' </summary>
-    Public ReadOnly Property IsVisible() As Boolean
-        Get
-            Return Availability = VelratoWorkspaceMetricAvailability.Available
-        End Get
-    End Property
-End Class
-
-Public Class VelratoWorkspaceMovementPage
-    Public Property Rows() As DataTable = New DataTable()
-    Public Property Columns() As List(Of VelratoWorkspaceGridColumnDefinition) = New List(Of VelratoWorkspaceGridColumnDefinition)()
-    Public Property PageIndex() As Integer = 1
-    Public Property PageSize() As Integer = 100
-    Public Property TotalRows() As Integer
-End Class
-
 Public Class VelratoWorkspaceChartBindingDefinition
     Public Property ArgumentMember() As String = String.Empty
     Public Property ValueMember() As String = String.Empty
@@ -555,31 +498,9 @@ Public Class VelratoWorkspaceChartBindingDefinition
     End Property
 End Class
 
-Public Class VelratoWorkspaceDashboardSnapshot
+Partial Public Class VelratoWorkspaceDashboardSnapshot
     Public Property Mode() As VelratoWorkspaceDashboardMode = VelratoWorkspaceDashboardMode.Sales
     Public Property EnableDetailedInvoiceAnalytics() As Boolean = True
-    Public Property Metrics() As List(Of VelratoWorkspaceMetric) = New List(Of VelratoWorkspaceMetric)()
-    Public Property Trend() As DataTable = New DataTable()
-    Public Property TopAccounts() As DataTable = New DataTable()
-    Public Property CashAccounts() As DataTable = New DataTable()
-    Public Property MovementColumns() As List(Of VelratoWorkspaceGridColumnDefinition) = New List(Of VelratoWorkspaceGridColumnDefinition)()
-
-    Public Property TrendUsesAmount() As Boolean
-    Public Property TrendArgumentMember() As String = String.Empty
-    Public Property TrendDrilldownKey() As String = String.Empty
-    Public Property TrendTitle() As String = String.Empty
-
-    Public Property SecondaryAnalysisTitle() As String = String.Empty
-
-    Public Property TrendBinding() As VelratoWorkspaceChartBindingDefinition = New VelratoWorkspaceChartBindingDefinition()
-
-    Public Property MetricsErrorMessage() As String = String.Empty
-
-    Public Property TrendErrorMessage() As String = String.Empty
-
-    Public Property PrimaryAnalysisErrorMessage() As String = String.Empty
-
-    Public Property SecondaryAnalysisErrorMessage() As String = String.Empty
 
     ''' <summary>
     ''' True when any section recorded an error message, even if others loaded.
