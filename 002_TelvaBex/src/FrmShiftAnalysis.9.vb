@@ -18,8 +18,6 @@ Partial Public Class FrmShiftAnalysis
 
 #Region " ShiftID Property "
 
-    Public Property SelectedShiftID As Long
-
 #End Region
 
     Private Function GetFatoraData(baseDocumentType As Long) As DataTable
