@@ -7,7 +7,7 @@ Imports DevExpress.XtraTab
 Partial Public Class FrmShortCut
     Inherits DevExpress.XtraEditors.XtraForm
 
-    Private WithEvents ShortcutClickTimer As Timer
+    Private WithEvents ShortcutClickTimer As New System.Windows.Forms.Timer() With {.Interval = 25}
 
     Public Property OpenType As String
     Public Property FatoraForm As FrmFatora

@@ -27,6 +27,5 @@ Partial Class FrmShortCut
     Private ReadOnly ButtonByName As Dictionary(Of String, DevExpress.XtraEditors.SimpleButton) = New Dictionary(Of String, DevExpress.XtraEditors.SimpleButton)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly ButtonRowByName As Dictionary(Of String, DataRow) = New Dictionary(Of String, DataRow)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly SmartDeviceByButtonName As Dictionary(Of String, String) = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-    Private Property ShortcutClickTimer As System.Windows.Forms.Timer = New System.Windows.Forms.Timer() With {.Interval = 25}
     Private ShortcutButtonHandlersAttached As Boolean = False
 End Class
