@@ -21,6 +21,7 @@ namespace DevExpress.Spreadsheet
     public enum SpreadsheetVerticalAlignment { Top, Center, Bottom, Justify, Distributed }
     public enum BorderLineStyle { None, Thin, Medium, Dashed, Dotted, Thick, Double, Hair }
     public enum PageOrientation { Default, Portrait, Landscape }
+    public enum WorksheetVisibilityType { Visible, Hidden, VeryHidden }
 
     public interface ISpreadsheetComponent
     {
@@ -294,6 +295,11 @@ namespace DevExpress.Spreadsheet
         }
         public string Name { get => Sheet.Name; set => Sheet.Name = value; }
         public int Index => Sheet.Position - 1;
+        public WorksheetVisibilityType VisibilityType
+        {
+            get => (WorksheetVisibilityType)(int)Sheet.Visibility;
+            set => Sheet.Visibility = (XLWorksheetVisibility)(int)value;
+        }
         public Cell this[int row, int column] => new Cell(Sheet.Cell(row + 1, column + 1));
         public CellRange this[string reference] => Range[reference];
         public Cell Cells(int row, int column) => this[row, column];

@@ -40,7 +40,7 @@ namespace DevExpress.XtraReports.Parameters
 
     public class ParameterLayoutItem : ParameterPanelLayoutItem
     {
-        public ParameterLayoutItem(Parameter parameter, Orientation orientation) { Parameter = parameter; Orientation = orientation; }
+        public ParameterLayoutItem(Parameter parameter, Orientation orientation = Orientation.Horizontal) { Parameter = parameter; Orientation = orientation; }
         public Parameter Parameter { get; }
     }
 

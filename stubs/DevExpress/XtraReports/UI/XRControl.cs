@@ -140,6 +140,8 @@ namespace DevExpress.XtraReports.UI
         public PointFloat LocationFloat { get => new PointFloat(LeftF, TopF); set { LeftF = value.X; TopF = value.Y; } }
         public PointF LocationF { get => new PointF(LeftF, TopF); set { LeftF = value.X; TopF = value.Y; } }
         public SizeF SizeF { get => new SizeF(WidthF, HeightF); set { WidthF = value.Width; HeightF = value.Height; } }
+        public float RightF => LeftF + WidthF;
+        public float BottomF => TopF + HeightF;
         public RectangleF BoundsF { get => new RectangleF(LeftF, TopF, WidthF, HeightF); set { LocationF = value.Location; SizeF = value.Size; } }
         public float Dpi { get; set; } = 100f;
         public bool CanGrow { get; set; } = true;
@@ -224,7 +226,9 @@ namespace DevExpress.XtraReports.UI
         }
     }
 
-    public class XRLabel : XRControl
+    public class XRFieldEmbeddableControl : XRControl { }
+
+    public class XRLabel : XRFieldEmbeddableControl
     {
         public XRSummary Summary { get; set; } = new XRSummary();
         public TextFitMode TextFitMode { get; set; }
@@ -280,6 +284,7 @@ namespace DevExpress.XtraReports.UI
         public XRTableRowCollection Rows { get; }
         public string OddStyleName { get; set; }
         public string EvenStyleName { get; set; }
+        public ProcessHiddenCellMode ProcessHiddenCellMode { get; set; }
         public void BeginInit() { }
         public void EndInit() { }
         public void BeginInit(bool suspendLayout) { }
