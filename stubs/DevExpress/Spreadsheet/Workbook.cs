@@ -210,6 +210,7 @@ namespace DevExpress.Spreadsheet
         internal WorksheetView(IXLWorksheet ws) { this.ws = ws; }
         public bool ShowRightToLeft { get => ws.RightToLeft; set => ws.RightToLeft = value; }
         public bool ShowGridlines { get => ws.ShowGridLines; set => ws.ShowGridLines = value; }
+        public int Zoom { get => ws.SheetView.ZoomScale; set => ws.SheetView.ZoomScale = Math.Max(10, Math.Min(400, value)); }
         public float ZoomFactor { get => ws.SheetView.ZoomScale / 100f; set => ws.SheetView.ZoomScale = (int)Math.Round(Math.Max(0.1f, Math.Min(4f, value)) * 100); }
         public PageOrientation Orientation
         {

@@ -34,6 +34,8 @@ namespace DevExpress.XtraPrinting
         public RectangleF Rect { get; set; }
         public object Value { get; set; }
         public bool Separable { get; set; } = true;
+        public bool SeparableHorz { get; set; } = true;
+        public bool SeparableVert { get; set; } = true;
         internal virtual string PlainText => null;
     }
 
@@ -58,6 +60,9 @@ namespace DevExpress.XtraPrinting
     public class ImageBrick : VisualBrick
     {
         public Image Image { get; set; }
+        public ImageSizeMode SizeMode { get; set; }
+        public ImageAlignment ImageAlignment { get; set; }
+        public bool DisposeImage { get; set; }
     }
 
     public class PageInfoBrick : TextBrick { }

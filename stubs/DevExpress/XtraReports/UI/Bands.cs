@@ -39,13 +39,13 @@ namespace DevExpress.XtraReports.UI
         /// <summary>The band's lines for the current row: controls at one height share a line; table rows and subreports keep their own lines.</summary>
         internal virtual IEnumerable<string> PrintBand(ReportContext ctx)
         {
-            Bind(ctx);
+            BindToRow(ctx);
             if (!Visible || !RaiseBeforePrint()) return Enumerable.Empty<string>();
             var items = new List<(int top, int seq, string text)>();
             int seq = 0;
             foreach (var c in ctx.Order(Controls))
             {
-                c.Bind(ctx);
+                c.BindToRow(ctx);
                 if (!c.Visible || !c.RaiseBeforePrint() || !c.Visible) continue;
                 var parts = c.PrintedText(ctx).ToList();
                 if (c is XRTable || c is XRSubreport) foreach (var p in parts) items.Add(((int)Math.Round(c.TopF), ++seq, p));
@@ -108,6 +108,11 @@ namespace DevExpress.XtraReports.UI
         public string FilterString { get; set; }
         public Parameters.ParameterCollection Parameters { get; } = new Parameters.ParameterCollection();
         public CalculatedFieldCollection CalculatedFields { get; } = new CalculatedFieldCollection();
+        private ReportContext current;
+        private object currentRow;
+
+        /// <summary>A field of the row this report (or detail report) is printing now.</summary>
+        public object GetCurrentColumnValue(string columnName) => current?.FieldOf(currentRow, columnName);
 
         /// <summary>Finds a control by name in all bands (nested when asked).</summary>
         public XRControl FindControl(string name, bool ignoreCase)
@@ -140,7 +145,8 @@ namespace DevExpress.XtraReports.UI
             var outer = (ctx.Rows, ctx.Row, ctx.Index, ctx.InDetail);
             ctx.Rows = rows; ctx.Index = -1; ctx.InDetail = false;
             ctx.Row = rows.Count > 0 ? rows[0] : null;
-            void Print(BandKind kind) { foreach (var b in Bands.Where(x => x.BandKind == kind)) lines.AddRange(b.PrintBand(ctx)); }
+            current = ctx;
+            void Print(BandKind kind) { currentRow = ctx.Row; foreach (var b in Bands.Where(x => x.BandKind == kind)) lines.AddRange(b.PrintBand(ctx)); }
             Print(BandKind.TopMargin); Print(BandKind.ReportHeader); Print(BandKind.PageHeader);
             var header = Bands.OfType<GroupHeaderBand>().OrderBy(g => g.Level).FirstOrDefault(g => g.GroupFields.Count > 0);
             var groups = header == null
@@ -180,7 +186,7 @@ namespace DevExpress.XtraReports.UI
 
         internal IEnumerable<string> PrintDetail(ReportContext ctx)
         {
-            Bind(ctx);
+            BindToRow(ctx);
             if (!Visible || !RaiseBeforePrint()) return Enumerable.Empty<string>();
             var lines = PrintRows(ctx, ctx.ChildRows(this)).ToList();
             RaiseAfterPrint();

@@ -175,7 +175,7 @@ namespace DevExpress.XtraReports.UI
         internal void RaiseAfterPrint() => AfterPrint?.Invoke(this, EventArgs.Empty);
 
         /// <summary>Applies its expression bindings and data bindings to the current row.</summary>
-        internal virtual void Bind(ReportContext ctx)
+        internal virtual void BindToRow(ReportContext ctx)
         {
             foreach (var b in DataBindings)
             {
@@ -217,7 +217,7 @@ namespace DevExpress.XtraReports.UI
             var parts = new List<string>();
             foreach (var c in ctx.Order(Controls))
             {
-                c.Bind(ctx);
+                c.BindToRow(ctx);
                 if (!c.Visible || !c.RaiseBeforePrint() || !c.Visible) continue;
                 parts.AddRange(c.PrintedText(ctx));
                 c.RaiseAfterPrint();

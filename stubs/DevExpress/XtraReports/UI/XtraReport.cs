@@ -144,6 +144,7 @@ namespace DevExpress.XtraReports.UI
     public class ReportPrintTool : IDisposable
     {
         public ReportPrintTool(IReport report) { Report = report as XtraReport; }
+        public ReportPrintTool(IReport report, bool createDocument) : this(report) { if (createDocument) Report?.CreateDocument(); }
         public XtraReport Report { get; }
         public PrintingSystemBase PrintingSystem => Report.PrintingSystem;
         public void ShowPreview() => Report.ShowPreview();
