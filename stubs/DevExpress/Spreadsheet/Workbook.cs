@@ -380,7 +380,14 @@ namespace DevExpress.Spreadsheet
                         foreach (var field in Csv.Split(line, format == DocumentFormat.Text ? '\t' : ',')) ws.Cell(r, c++).Value = field;
                     }
             }
-            else Book = new XLWorkbook(stream);
+            else
+            {
+                // The workbook reads its parts from this stream again when saved, so it keeps its own copy.
+                var copy = new MemoryStream();
+                stream.CopyTo(copy);
+                copy.Position = 0;
+                Book = new XLWorkbook(copy);
+            }
             DocumentLoaded?.Invoke(this, EventArgs.Empty);
         }
 

@@ -289,7 +289,7 @@ namespace DevExpress.XtraReports.UI
         public void EndInit() { }
         public void BeginInit(bool suspendLayout) { }
         public void EndInit(bool resumeLayout) { }
-        internal override IEnumerable<string> PrintedText(ReportContext ctx) => Children(ctx).Select(l => "\n" + l);
+        internal override IEnumerable<string> PrintedText(ReportContext ctx) => Children(ctx);
     }
 
     public class XRPanel : XRControl { }
