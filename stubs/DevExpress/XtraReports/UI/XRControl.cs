@@ -347,6 +347,13 @@ namespace DevExpress.XtraReports.UI
         internal override IEnumerable<string> PrintedText(ReportContext ctx) { if (!string.IsNullOrEmpty(Text)) yield return "[" + Text + "]"; }
     }
 
+    /// <summary>A report chart: keeps its series (the charts stand-in's series objects) and prints their names.</summary>
+    public class XRChart : XRControl
+    {
+        public List<object> Series { get; } = new List<object>();
+        internal override IEnumerable<string> PrintedText(ReportContext ctx) { if (Series.Count > 0) yield return "[chart: " + string.Join(", ", Series) + "]"; }
+    }
+
     public class XRPdfContent : XRControl
     {
         public object Source { get; set; }
