@@ -43,10 +43,9 @@ namespace DevExpress.Pdf
 
     public class PdfPage
     {
-        internal PdfPage(PdfRectangle crop, int rotation) { CropBox = crop; MediaBox = crop; Rotate = rotation; }
+        internal PdfPage(PdfRectangle crop, int rotation) { CropBox = crop; Rotate = rotation; }
         public PdfRectangle CropBox { get; }
-        public PdfRectangle MediaBox { get; }
-        public int Rotate { get; }
+        internal int Rotate { get; }
     }
 
     public class PdfDocument

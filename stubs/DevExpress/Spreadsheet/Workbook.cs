@@ -99,8 +99,6 @@ namespace DevExpress.Spreadsheet
         internal Borders(IXLBorder b) { this.b = b; }
         public Border TopBorder => new Border(b, "Top");
         public Border BottomBorder => new Border(b, "Bottom");
-        public Border LeftBorder => new Border(b, "Left");
-        public Border RightBorder => new Border(b, "Right");
         public void SetAllBorders(Color color, BorderLineStyle style)
         {
             var s = (XLBorderStyleValues)Enum.Parse(typeof(XLBorderStyleValues), style.ToString());
@@ -150,9 +148,7 @@ namespace DevExpress.Spreadsheet
         public int RightColumnIndex => Range.RangeAddress.LastAddress.ColumnNumber - 1;
         public int RowCount => Range.RowCount();
         public int ColumnCount => Range.ColumnCount();
-        public string GetReferenceA1() => Range.RangeAddress.ToStringRelative();
         public void Merge() => Range.Merge();
-        public void UnMerge() => Range.Unmerge();
         public void AutoFitColumns() => Range.Worksheet.Columns(LeftColumnIndex + 1, RightColumnIndex + 1).AdjustToContents();
         public void AutoFitRows() => Range.Worksheet.Rows(TopRowIndex + 1, BottomRowIndex + 1).AdjustToContents();
         public override string ToString() => Convert.ToString(Value);
@@ -242,7 +238,6 @@ namespace DevExpress.Spreadsheet
     {
         private readonly IXLWorksheet ws;
         internal WorksheetHeaderFooterOptions(IXLWorksheet ws) { this.ws = ws; }
-        public HeaderFooterSection OddHeader => new HeaderFooterSection(ws.PageSetup.Header);
         public HeaderFooterSection OddFooter => new HeaderFooterSection(ws.PageSetup.Footer);
     }
 
@@ -315,9 +310,7 @@ namespace DevExpress.Spreadsheet
         public PictureCollection Pictures { get; }
         public Charts.ChartCollection Charts { get; } = new Charts.ChartCollection();
         public CellRange SelectedCell { get => new CellRange(Sheet.ActiveCell?.AsRange() ?? Sheet.Cell(1, 1).AsRange()); set => value.First.SetActive(); }
-        public CellRange GetUsedRange() => new CellRange(Sheet.RangeUsed() ?? Sheet.Range(1, 1, 1, 1));
         public void FreezeRows(int rowIndex) => Sheet.SheetView.FreezeRows(rowIndex + 1);
-        public void FreezeColumns(int columnIndex) => Sheet.SheetView.FreezeColumns(columnIndex + 1);
         public void FreezePanes(int rowIndex, int columnIndex) => Sheet.SheetView.Freeze(rowIndex + 1, columnIndex + 1);
         public void SetPrintRange(CellRange range) { Sheet.PageSetup.PrintAreas.Clear(); Sheet.PageSetup.PrintAreas.Add(range.Range.RangeAddress.ToStringRelative()); }
     }

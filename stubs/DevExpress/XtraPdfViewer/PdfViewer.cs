@@ -36,7 +36,6 @@ namespace DevExpress.XtraPdfViewer
         public bool ReadOnly { get; set; }
         public bool IsDocumentOpened => processor != null;
         public int PageCount => pageTexts.Length;
-        public string DocumentFilePath { get; private set; }
         public event EventHandler DocumentChanged;
 
         public int CurrentPageNumber
@@ -45,7 +44,7 @@ namespace DevExpress.XtraPdfViewer
             set { current = Math.Max(1, Math.Min(value, Math.Max(1, PageCount))); ShowPage(); }
         }
 
-        public void LoadDocument(string path) { DocumentFilePath = path; using (var fs = File.OpenRead(path)) LoadDocument(fs); }
+        public void LoadDocument(string path) { using (var fs = File.OpenRead(path)) LoadDocument(fs); }
         public void LoadDocument(Stream stream)
         {
             CloseDocument();

@@ -18,6 +18,5 @@ namespace DevExpress.XtraPrinting.Preview
         private void ShowDocument() { var ps = PrintingSystem; box.Text = ps == null ? "" : PlainExport.Text(ps); }
 
         public override void Refresh() { ShowDocument(); base.Refresh(); }
-        public void InitiateDocumentCreation() { (source as DevExpress.XtraReports.UI.XtraReport)?.CreateDocument(); ShowDocument(); }
     }
 }

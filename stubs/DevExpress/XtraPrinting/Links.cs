@@ -33,7 +33,6 @@ namespace DevExpress.XtraPrinting
     {
         public RectangleF Rect { get; set; }
         public object Value { get; set; }
-        public bool Separable { get; set; } = true;
         public bool SeparableHorz { get; set; } = true;
         public bool SeparableVert { get; set; } = true;
         internal virtual string PlainText => null;
@@ -221,7 +220,6 @@ namespace DevExpress.XtraPrinting
         public void ShowRibbonPreview(object lookAndFeel = null) => ShowPreview();
         public void ShowRibbonPreviewDialog(object lookAndFeel = null) => ShowPreviewDialog();
         public void Print(string printerName = null) { EnsureDocument(); PrintingSystemBase.Print(printerName); }
-        public void PrintDlg() { EnsureDocument(); PrintingSystemBase.PrintDialog(); }
         public void ExportToPdf(string path) => ExportToPdf(path, null);
         public void ExportToPdf(string path, PdfExportOptions options) { EnsureDocument(); PrintingSystemBase.ExportToPdf(path, options); }
         public void ExportToXlsx(string path) { EnsureDocument(); PrintingSystemBase.ExportToXlsx(path); }

@@ -42,7 +42,6 @@ namespace DevExpress.XtraPrinting
     {
         public TextExportMode TextExportMode { get; set; }
         public string SheetName { get; set; }
-        public bool ShowGridLines { get; set; }
     }
 
     public class XtraPageSettings

@@ -16,7 +16,6 @@ namespace DevExpress.XtraReports.Parameters
         public string Description { get; set; }
         public bool Visible { get; set; } = true;
         public bool AllowNull { get; set; }
-        public bool MultiValue { get; set; }
         public object Value { get; set; }
         public Type Type { get => type; set => type = value ?? typeof(string); }
         /// <summary>The value as text, as the designer writes it; read back converted to Type.</summary>

@@ -36,7 +36,7 @@ namespace DevExpress.XtraReports.UI
         public PrintOnPages PrintOn { get; set; }
         public int Level { get; set; }
 
-        /// <summary>The band's lines for the current row: controls at one height share a line; table rows and subreports keep their own lines.</summary>
+        /// <summary>The band's lines for the current row: controls at one height share a line; table rows keep their own lines.</summary>
         internal virtual IEnumerable<string> PrintBand(ReportContext ctx)
         {
             BindToRow(ctx);
@@ -48,7 +48,7 @@ namespace DevExpress.XtraReports.UI
                 c.BindToRow(ctx);
                 if (!c.Visible || !c.RaiseBeforePrint() || !c.Visible) continue;
                 var parts = c.PrintedText(ctx).ToList();
-                if (c is XRTable || c is XRSubreport) foreach (var p in parts) items.Add(((int)Math.Round(c.TopF), ++seq, p));
+                if (c is XRTable) foreach (var p in parts) items.Add(((int)Math.Round(c.TopF), ++seq, p));
                 else if (parts.Count > 0) items.Add(((int)Math.Round(c.TopF), 0, string.Join(" ", parts)));
                 c.RaiseAfterPrint();
             }

@@ -77,12 +77,7 @@ namespace DevExpress.XtraReports.UI
         public string FormatString { get; set; }
     }
 
-    public class XRBindingCollection : Collection<XRBinding>
-    {
-        public XRBinding Add(string propertyName, object dataSource, string dataMember) { var b = new XRBinding(propertyName, dataSource, dataMember); Add(b); return b; }
-        public XRBinding Add(string propertyName, object dataSource, string dataMember, string formatString) { var b = new XRBinding(propertyName, dataSource, dataMember, formatString); Add(b); return b; }
-        public XRBinding this[string propertyName] => this.FirstOrDefault(b => b.PropertyName == propertyName);
-    }
+    public class XRBindingCollection : Collection<XRBinding> { }
 
     public class Formatting
     {
@@ -140,7 +135,6 @@ namespace DevExpress.XtraReports.UI
         public PointFloat LocationFloat { get => new PointFloat(LeftF, TopF); set { LeftF = value.X; TopF = value.Y; } }
         public PointF LocationF { get => new PointF(LeftF, TopF); set { LeftF = value.X; TopF = value.Y; } }
         public SizeF SizeF { get => new SizeF(WidthF, HeightF); set { WidthF = value.Width; HeightF = value.Height; } }
-        public float RightF => LeftF + WidthF;
         public float BottomF => TopF + HeightF;
         public RectangleF BoundsF { get => new RectangleF(LeftF, TopF, WidthF, HeightF); set { LocationF = value.Location; SizeF = value.Size; } }
         public float Dpi { get; set; } = 100f;
@@ -151,7 +145,6 @@ namespace DevExpress.XtraReports.UI
         public bool Multiline { get; set; }
         public string TextFormatString { get; set; }
         public bool LockedInUserDesigner { get; set; }
-        public string StyleName { get; set; }
         public StylePriority StylePriority { get; } = new StylePriority();
         public ExpressionBindingCollection ExpressionBindings { get; } = new ExpressionBindingCollection();
         public XRBindingCollection DataBindings { get; } = new XRBindingCollection();
@@ -233,8 +226,6 @@ namespace DevExpress.XtraReports.UI
         public XRSummary Summary { get; set; } = new XRSummary();
         public TextFitMode TextFitMode { get; set; }
         public bool AllowMarkupText { get; set; }
-        public ProcessHiddenCellMode ProcessDuplicatesMode { get; set; }
-        public float Angle { get; set; }
     }
 
     public class XRTableCell : XRLabel
@@ -273,7 +264,6 @@ namespace DevExpress.XtraReports.UI
         internal XRTableRowCollection(XRTable owner) { this.owner = owner; }
         public void AddRange(IEnumerable<XRTableRow> items) { foreach (var i in items.ToList()) Add(i); }
         public XRTableRow FirstRow => Count > 0 ? this[0] : null;
-        public XRTableRow LastRow => Count > 0 ? this[Count - 1] : null;
         protected override void InsertItem(int index, XRTableRow item) { base.InsertItem(index, item); owner.Controls.Insert(Math.Min(index, owner.Controls.Count), item); }
         protected override void RemoveItem(int index) { owner.Controls.Remove(this[index]); base.RemoveItem(index); }
     }
@@ -305,7 +295,6 @@ namespace DevExpress.XtraReports.UI
     public class XRPageInfo : XRLabel
     {
         public PageInfo PageInfo { get; set; } = PageInfo.NumberOfTotal;
-        public int StartPageNumber { get; set; } = 1;
         internal override IEnumerable<string> PrintedText(ReportContext ctx)
         {
             var fmt = string.IsNullOrEmpty(TextFormatString) ? null : TextFormatString;
@@ -358,12 +347,6 @@ namespace DevExpress.XtraReports.UI
     {
         public object Source { get; set; }
         public string SourceUrl { get; set; }
-    }
-
-    public class XRSubreport : XRControl
-    {
-        public XtraReport ReportSource { get; set; }
-        internal override IEnumerable<string> PrintedText(ReportContext ctx) => ReportSource == null ? Enumerable.Empty<string>() : ReportSource.BuildLines();
     }
 
     public class XRControlStyle : Component

@@ -82,8 +82,6 @@ namespace DevExpress.XtraReports.UI
         public void ShowPreviewDialog() { EnsureDocument(); PlainExport.ShowPreview(PrintingSystem, Title, true); }
         public void ShowRibbonPreview() => ShowPreview();
         public void ShowRibbonPreviewDialog() => ShowPreviewDialog();
-        public void ShowDesigner() => ShowPreview();
-        public void ShowDesignerDialog() => ShowPreviewDialog();
         public void Print() => Print(PrinterName);
         public void Print(string printerName) { EnsureDocument(); PlainExport.Print(PrintingSystem, printerName, false); }
         public bool? PrintDialog() { EnsureDocument(); PlainExport.Print(PrintingSystem, PrinterName, true); return true; }
