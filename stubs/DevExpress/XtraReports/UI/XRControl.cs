@@ -12,7 +12,7 @@ using DevExpress.XtraPrinting;
 
 namespace DevExpress.XtraReports.UI
 {
-    public enum RightToLeft { Inherit, No, Yes }
+    public enum RightToLeft { No, Yes, Inherit }
     public enum RightToLeftLayout { No, Yes }
     public enum TextFitMode { None, ShrinkOnly, GrowOnly, ShrinkAndGrow }
     public enum LineDirection { Horizontal, Vertical, Slant, BackSlant }
