@@ -226,6 +226,7 @@ namespace DevExpress.XtraReports.UI
         public XRSummary Summary { get; set; } = new XRSummary();
         public TextFitMode TextFitMode { get; set; }
         public bool AllowMarkupText { get; set; }
+        public float Angle { get; set; }
     }
 
     public class XRTableCell : XRLabel
