@@ -162,6 +162,12 @@ namespace DevExpress.XtraEditors
         }
     }
 
+    public class DateTimeOffsetEdit : DateEdit
+    {
+        protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemDateTimeOffsetEdit();
+        public new RepositoryItemDateTimeOffsetEdit Properties => (RepositoryItemDateTimeOffsetEdit)base.Properties;
+    }
+
     public class TimeEdit : ButtonEdit
     {
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemTimeEdit();

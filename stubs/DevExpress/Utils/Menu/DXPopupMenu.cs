@@ -75,6 +75,7 @@ namespace DevExpress.Utils.Menu
     public class DXPopupMenu : DXSubMenuItem
     {
         public DXPopupMenu() { }
+        public DXPopupMenu(DPI.ScaleHelper scaleHelper) { }
         public DXPopupMenu(EventHandler beforePopup) { if (beforePopup != null) BeforePopup += beforePopup; }
         public MenuViewType MenuViewType { get; set; }
         public bool IsRightToLeft { get; set; }

@@ -1,4 +1,11 @@
 // Stands in for DevExpress.XtraEditors.Controls: enumerations the project's editors set.
+namespace DevExpress.XtraEditors
+{
+    public enum PopupCloseMode { Normal, Immediate, Cancel, ButtonClick, CloseUpKey }
+    public enum TileItemBorderVisibility { Auto, Always, Never }
+    public enum TileControlScrollMode { Default, ScrollBar, TouchScrollBar, ScrollButtons, None }
+}
+
 namespace DevExpress.XtraEditors.Controls
 {
     public enum ButtonPredefines { Glyph = 0, Close, Right, Left, Up, Down, Ellipsis, Combo, Undo, Redo, OK, Delete, Plus, Minus, SpinUp, SpinDown, SpinRight, SpinLeft, DropDown, Search, Clear, Separator, Default = 99 }
@@ -13,5 +20,4 @@ namespace DevExpress.XtraEditors.Controls
     public enum StyleIndeterminate { Unchecked, Grayed, Inactive }
     public enum CheckStyles { Standard, Radio, Style1, Style2, UserDefined }
     public enum CameraMenuItemVisibility { Auto, Always, Never }
-    public enum PopupCloseMode { Normal, Immediate, Cancel, ButtonClick, CloseUpKey }
 }

@@ -252,3 +252,10 @@ namespace DevExpress.XtraEditors.Repository
 
     public enum SpinStyles { Vertical, Horizontal }
 }
+
+namespace DevExpress.XtraEditors.Repository
+{
+    /// <summary>Predefined editor buttons: clear and search.</summary>
+    public class ClearButton : EditorButton { public ClearButton() : base(ButtonPredefines.Clear) { } }
+    public class SearchButton : EditorButton { public SearchButton() : base(ButtonPredefines.Search) { } }
+}
