@@ -119,10 +119,10 @@ namespace DevExpress.XtraLayout
         public virtual LayoutControl Owner => Parent?.Owner;
         public void HideToCustomization() { Visibility = LayoutVisibility.Never; }
         public void RestoreFromCustomization() { Visibility = LayoutVisibility.Always; }
-        internal void Changed() => Owner?.PerformLayout();
+        internal void Changed() { var o = Owner; if (o != null && !o.IsDisposed && !o.Disposing) o.PerformLayout(); }
         public void BeginInit() { }
         public void EndInit() { }
-        protected override void Dispose(bool disposing) { IsDisposed = true; Parent?.Items.Remove(this); base.Dispose(disposing); }
+        protected override void Dispose(bool disposing) { IsDisposed = true; if (disposing) Parent?.Items.Remove(this); base.Dispose(disposing); }
 
         /// <summary>Where the caption was placed at the last layout, relative to the layout control.</summary>
         internal Rectangle CaptionBounds { get; set; }
