@@ -11,6 +11,8 @@ namespace DevExpress.XtraEditors
         public XtraMessageBoxArgs() { }
         public XtraMessageBoxArgs(IWin32Window owner, string text, string caption, DialogResult[] buttons, Icon icon, int defaultButtonIndex)
         { Owner = owner; Text = text; Caption = caption; Buttons = buttons; Icon = icon; DefaultButtonIndex = defaultButtonIndex; }
+        public XtraMessageBoxArgs(IWin32Window owner, string text, string caption, DialogResult[] buttons, Icon icon, EventHandler<XtraMessageShowingArgs> showing, int defaultButtonIndex, DefaultBoolean allowHtmlText, object imageOptions)
+            : this(owner, text, caption, buttons, icon, defaultButtonIndex) { AllowHtmlText = allowHtmlText; if (showing != null) Showing += showing; }
         public IWin32Window Owner { get; set; }
         public string Text { get; set; } = "";
         public string Caption { get; set; } = "";
@@ -18,7 +20,7 @@ namespace DevExpress.XtraEditors
         public Icon Icon { get; set; }
         public Image ImageOptions { get; set; }
         public int DefaultButtonIndex { get; set; }
-        public bool AllowHtmlText { get; set; }
+        public DefaultBoolean AllowHtmlText { get; set; }
         public int Delay { get; set; }
         public bool ShowTimerOnDefaultButton { get; set; }
         public bool DoNotShowAgainCheckBoxVisible { get; set; }
