@@ -18,6 +18,24 @@ namespace DevExpress.XtraEditors
             Controls.Add(box);
             Forward(box);
             box.TextChanged += (s, e) => OnBoxTextChanged();
+            box.MouseUp += (s, e) => { if (e.Button == MouseButtons.Right) ShowMenu(e.Location); };
+            box.ContextMenuStrip = new ContextMenuStrip();
+        }
+
+        public event BeforeShowMenuEventHandler BeforeShowMenu;
+
+        /// <summary>The edit menu (cut, copy, paste, select all); BeforeShowMenu handlers may add to it before it shows.</summary>
+        private void ShowMenu(Point location)
+        {
+            var menu = new Utils.Menu.DXPopupMenu();
+            menu.Items.Add(new Utils.Menu.DXMenuItem("Cut", (s, e) => box.Cut()) { Enabled = !box.ReadOnly && box.SelectionLength > 0 });
+            menu.Items.Add(new Utils.Menu.DXMenuItem("Copy", (s, e) => box.Copy()) { Enabled = box.SelectionLength > 0 });
+            menu.Items.Add(new Utils.Menu.DXMenuItem("Paste", (s, e) => box.Paste()) { Enabled = !box.ReadOnly });
+            menu.Items.Add(new Utils.Menu.DXMenuItem("Select All", (s, e) => box.SelectAll()) { BeginGroup = true });
+            var args = new BeforeShowMenuEventArgs(menu, location);
+            BeforeShowMenu?.Invoke(this, args);
+            Properties.RaiseBeforeShowMenu(this, args);
+            if (menu.Items.Count > 0) menu.ShowPopup(box, location);
         }
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemTextEdit();
         public new RepositoryItemTextEdit Properties => (RepositoryItemTextEdit)base.Properties;

@@ -11,6 +11,15 @@ namespace DevExpress.XtraEditors.Controls
     }
     public delegate void ButtonPressedEventHandler(object sender, ButtonPressedEventArgs e);
 
+    public class BeforeShowMenuEventArgs : EventArgs
+    {
+        public BeforeShowMenuEventArgs(Utils.Menu.DXPopupMenu menu, System.Drawing.Point location) { Menu = menu; Location = location; }
+        public Utils.Menu.DXPopupMenu Menu { get; }
+        public System.Drawing.Point Location { get; }
+        public bool RestoreMenu { get; set; }
+    }
+    public delegate void BeforeShowMenuEventHandler(object sender, BeforeShowMenuEventArgs e);
+
     public class ChangingEventArgs : CancelEventArgs
     {
         public ChangingEventArgs(object oldValue, object newValue) { OldValue = oldValue; NewValue = newValue; }

@@ -22,6 +22,7 @@ namespace DevExpress.XtraEditors.Repository
         public bool AutoHeight { get; set; } = true;
         public bool ReadOnly { get => readOnly; set { readOnly = value; OnPropertiesChanged(); } }
         public bool AllowFocused { get; set; } = true;
+        public string NullText { get; set; } = "";
         public string AccessibleName { get; set; }
         public string AccessibleDescription { get; set; }
         public BorderStyles BorderStyle { get; set; }
@@ -54,6 +55,7 @@ namespace DevExpress.XtraEditors.Repository
         public virtual string GetDisplayText(object editValue) => GetDisplayText(DisplayFormat, editValue);
         public virtual string GetDisplayText(FormatInfo format, object editValue)
         {
+            if ((editValue == null || editValue is DBNull) && !string.IsNullOrEmpty(NullText)) return NullText;
             var text = (format ?? DisplayFormat).GetDisplayText(editValue);
             if (CustomDisplayText != null) { var e = new CustomDisplayTextEventArgs(editValue, text); CustomDisplayText(this, e); text = e.DisplayText; }
             return text;
@@ -109,7 +111,6 @@ namespace DevExpress.XtraEditors.Repository
         public char PasswordChar { get => passwordChar; set { passwordChar = value; OnPropertiesChanged(); } }
         public bool UseSystemPasswordChar { get => useSystemPasswordChar; set { useSystemPasswordChar = value; OnPropertiesChanged(); } }
         public CharacterCasing CharacterCasing { get => characterCasing; set { characterCasing = value; OnPropertiesChanged(); } }
-        public string NullText { get; set; } = "";
         public string NullValuePrompt { get; set; } = "";
         public bool NullValuePromptShowForEmptyValue { get; set; }
         public bool ShowNullValuePromptWhenFocused { get; set; }
@@ -122,11 +123,8 @@ namespace DevExpress.XtraEditors.Repository
         public string EditMask { get => Mask.EditMask; set => Mask.EditMask = value; }
         public ContextImageOptions ContextImageOptions { get; } = new ContextImageOptions();
         public System.Windows.Forms.Padding Padding { get; set; }
-        public override string GetDisplayText(FormatInfo format, object editValue)
-        {
-            if ((editValue == null || editValue is DBNull) && !string.IsNullOrEmpty(NullText)) return NullText;
-            return base.GetDisplayText(format, editValue);
-        }
+        public event BeforeShowMenuEventHandler BeforeShowMenu;
+        internal void RaiseBeforeShowMenu(object sender, BeforeShowMenuEventArgs e) => BeforeShowMenu?.Invoke(sender, e);
         public override BaseEdit CreateEditor() => new TextEdit();
         public override void Assign(RepositoryItem item)
         {
