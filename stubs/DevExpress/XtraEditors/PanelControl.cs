@@ -100,7 +100,7 @@ namespace DevExpress.XtraEditors
     {
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public int BorderThickness { get; set; } = 1;
-        public DefaultBoolean AllowResize { get; set; }
+        public bool AllowResize { get; set; } = true;
         public bool AllowSnap { get; set; }
         public void BeginInit() { }
         public void EndInit() { }
