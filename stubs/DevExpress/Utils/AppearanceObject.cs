@@ -31,6 +31,20 @@ namespace DevExpress.Utils
         public Font GetFont() => Font;
         public Color GetForeColor() => ForeColor;
         public Color GetBackColor() => BackColor;
+        public Brush GetBackBrush(Drawing.GraphicsCache cache) => cache.GetSolidBrush(BackColor.IsEmpty ? SystemColors.Window : BackColor);
+        public Brush GetForeBrush(Drawing.GraphicsCache cache) => cache.GetSolidBrush(ForeColor.IsEmpty ? SystemColors.WindowText : ForeColor);
+        /// <summary>Draws text in the bounds with these colours, font and alignment.</summary>
+        public void DrawString(Drawing.GraphicsCache cache, string text, Rectangle bounds)
+        {
+            using (var format = new StringFormat())
+            {
+                format.Alignment = TextOptions.HAlignment == HorzAlignment.Center ? StringAlignment.Center : TextOptions.HAlignment == HorzAlignment.Far ? StringAlignment.Far : StringAlignment.Near;
+                format.LineAlignment = TextOptions.VAlignment == VertAlignment.Top ? StringAlignment.Near : TextOptions.VAlignment == VertAlignment.Bottom ? StringAlignment.Far : StringAlignment.Center;
+                if (TextOptions.WordWrap != WordWrap.Wrap) format.FormatFlags |= StringFormatFlags.NoWrap;
+                if (TextOptions.RightToLeft) format.FormatFlags |= StringFormatFlags.DirectionRightToLeft;
+                cache.Graphics.DrawString(text ?? "", Font, GetForeBrush(cache), bounds, format);
+            }
+        }
         public void Assign(AppearanceObject source)
         {
             if (source == null) return;
@@ -71,7 +85,8 @@ namespace DevExpress.Utils
         public WordWrap WordWrap { get; set; }
         public Trimming Trimming { get; set; }
         public HKeyPrefix HotkeyPrefix { get; set; }
-        public void Assign(TextOptions o) { HAlignment = o.HAlignment; VAlignment = o.VAlignment; WordWrap = o.WordWrap; Trimming = o.Trimming; HotkeyPrefix = o.HotkeyPrefix; }
+        public bool RightToLeft { get; set; }
+        public void Assign(TextOptions o) { HAlignment = o.HAlignment; VAlignment = o.VAlignment; WordWrap = o.WordWrap; Trimming = o.Trimming; HotkeyPrefix = o.HotkeyPrefix; RightToLeft = o.RightToLeft; }
     }
 
     /// <summary>Default colours and alignment a control falls back on.</summary>
