@@ -13,8 +13,10 @@ namespace DevExpress.XtraEditors
     public enum SplitFixedPanel { None, Panel1, Panel2 }
     public enum SplitCollapsePanel { None, Panel1, Panel2 }
 
-    public class SplitGroupPanel : Panel
+    public class SplitGroupPanel : Panel, ISupportInitialize
     {
+        public void BeginInit() { }
+        public void EndInit() { }
         public int MinSize { get; set; }
         public bool ShowCaption { get; set; }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
@@ -63,8 +65,10 @@ namespace DevExpress.XtraEditors
     }
 
     /// <summary>A line across the control.</summary>
-    public class SeparatorControl : Control
+    public class SeparatorControl : Control, ISupportInitialize
     {
+        public void BeginInit() { }
+        public void EndInit() { }
         public SeparatorControl() { SetStyle(ControlStyles.ResizeRedraw, true); Size = new Size(100, 20); Padding = new System.Windows.Forms.Padding(9); }
         public int LineThickness { get; set; } = 1;
         public Orientation LineOrientation { get; set; } = Orientation.Horizontal;
@@ -104,8 +108,10 @@ namespace DevExpress.XtraEditors
     }
 
     /// <summary>Draws its SVG image as blank (the bytes stay on the image).</summary>
-    public class SvgImageBox : Control
+    public class SvgImageBox : Control, ISupportInitialize
     {
+        public void BeginInit() { }
+        public void EndInit() { }
         public Utils.Svg.SvgImage SvgImage { get; set; }
         public SvgImageSizeMode SizeMode { get; set; }
         public object SelectionMode { get; set; }

@@ -17,8 +17,10 @@ namespace DevExpress.XtraEditors
         public ContentAlignment Alignment { get; set; } = ContentAlignment.MiddleLeft;
     }
 
-    public class LabelControl : Label
+    public class LabelControl : Label, System.ComponentModel.ISupportInitialize
     {
+        public void BeginInit() { }
+        public void EndInit() { }
         private LabelAutoSizeMode autoSizeMode;
         private string toolTip = "";
         public LabelControl() { AutoSize = true; }
