@@ -8,24 +8,36 @@ namespace DevExpress.Utils
     public class AppearanceObject
     {
         private Font font;
-        public AppearanceObject() { }
-        public AppearanceObject(AppearanceObject source) { if (source != null) Assign(source); }
-        public Color BackColor { get; set; } = Color.Empty;
-        public Color BackColor2 { get; set; } = Color.Empty;
-        public Color ForeColor { get; set; } = Color.Empty;
-        public Color BorderColor { get; set; } = Color.Empty;
-        public LinearGradientMode GradientMode { get; set; }
-        public Image Image { get; set; }
+        private Color backColor = Color.Empty, backColor2 = Color.Empty, foreColor = Color.Empty, borderColor = Color.Empty;
+        private LinearGradientMode gradientMode;
+        private Image image;
+        private FontStyle fontStyleDelta;
+        private float fontSizeDelta;
+        private int updating;
+        public AppearanceObject() { TextOptions.Owner = this; Options.Owner = this; }
+        public AppearanceObject(AppearanceObject source) : this() { if (source != null) Assign(source); }
+        /// <summary>Raised when a value changes, so the control showing it can repaint.</summary>
+        public event EventHandler Changed;
+        internal void OnChanged() { if (updating == 0) Changed?.Invoke(this, EventArgs.Empty); }
+        private void Set<T>(ref T field, T value) { if (Equals(field, value)) return; field = value; OnChanged(); }
+        // Setting a value also switches on its Use option, as the callers expect.
+        public Color BackColor { get => backColor; set { Options.UseBackColor = true; Set(ref backColor, value); } }
+        public Color BackColor2 { get => backColor2; set => Set(ref backColor2, value); }
+        public Color ForeColor { get => foreColor; set { Options.UseForeColor = true; Set(ref foreColor, value); } }
+        public Color BorderColor { get => borderColor; set { Options.UseBorderColor = true; Set(ref borderColor, value); } }
+        public LinearGradientMode GradientMode { get => gradientMode; set => Set(ref gradientMode, value); }
+        public Image Image { get => image; set { Options.UseImage = true; Set(ref image, value); } }
         public Font Font
         {
             get { var f = font ?? Control_DefaultFont; return FontStyleDelta == 0 && FontSizeDelta == 0 ? f : new Font(f.FontFamily, Math.Max(1, f.Size + FontSizeDelta), f.Style | FontStyleDelta); }
-            set { font = value; }
+            set { Options.UseFont = true; Set(ref font, value); }
         }
         public TextOptions TextOptions { get; } = new TextOptions();
         public AppearanceOptions Options { get; } = new AppearanceOptions();
         public string Name { get; set; }
-        public FontStyle FontStyleDelta { get; set; }
-        public float FontSizeDelta { get; set; }
+        internal bool HasFont => font != null || fontStyleDelta != 0 || fontSizeDelta != 0;
+        public FontStyle FontStyleDelta { get => fontStyleDelta; set => Set(ref fontStyleDelta, value); }
+        public float FontSizeDelta { get => fontSizeDelta; set => Set(ref fontSizeDelta, value); }
         public object Clone() { var c = new AppearanceObject(); c.Assign(this); return c; }
         private static Font Control_DefaultFont => System.Windows.Forms.Control.DefaultFont;
         public Font GetFont() => Font;
@@ -48,45 +60,63 @@ namespace DevExpress.Utils
         public void Assign(AppearanceObject source)
         {
             if (source == null) return;
-            BackColor = source.BackColor; BackColor2 = source.BackColor2; ForeColor = source.ForeColor; BorderColor = source.BorderColor;
-            GradientMode = source.GradientMode; Image = source.Image; font = source.font; FontStyleDelta = source.FontStyleDelta; FontSizeDelta = source.FontSizeDelta;
+            BeginUpdate();
+            backColor = source.backColor; backColor2 = source.backColor2; foreColor = source.foreColor; borderColor = source.borderColor;
+            gradientMode = source.gradientMode; image = source.image; font = source.font; fontStyleDelta = source.fontStyleDelta; fontSizeDelta = source.fontSizeDelta;
             TextOptions.Assign(source.TextOptions); Options.Assign(source.Options);
+            EndUpdate();
         }
         public void Reset()
         {
-            BackColor = BackColor2 = ForeColor = BorderColor = Color.Empty; font = null; Image = null;
+            BeginUpdate();
+            backColor = backColor2 = foreColor = borderColor = Color.Empty; font = null; image = null; fontStyleDelta = 0; fontSizeDelta = 0;
             TextOptions.Assign(new TextOptions()); Options.Assign(new AppearanceOptions());
+            EndUpdate();
         }
-        public void BeginUpdate() { }
-        public void EndUpdate() { }
+        public void BeginUpdate() => updating++;
+        public void EndUpdate() { if (updating > 0) updating--; OnChanged(); }
     }
 
     public class SerializableAppearanceObject : AppearanceObject { }
 
     public class AppearanceOptions
     {
-        public bool UseBackColor { get; set; }
-        public bool UseForeColor { get; set; }
-        public bool UseBorderColor { get; set; }
-        public bool UseFont { get; set; }
-        public bool UseTextOptions { get; set; }
-        public bool UseImage { get; set; }
+        private bool useBackColor, useForeColor, useBorderColor, useFont, useTextOptions, useImage;
+        internal AppearanceObject Owner;
+        private void Set(ref bool field, bool value) { if (field == value) return; field = value; Owner?.OnChanged(); }
+        public bool UseBackColor { get => useBackColor; set => Set(ref useBackColor, value); }
+        public bool UseForeColor { get => useForeColor; set => Set(ref useForeColor, value); }
+        public bool UseBorderColor { get => useBorderColor; set => Set(ref useBorderColor, value); }
+        public bool UseFont { get => useFont; set => Set(ref useFont, value); }
+        public bool UseTextOptions { get => useTextOptions; set => Set(ref useTextOptions, value); }
+        public bool UseImage { get => useImage; set => Set(ref useImage, value); }
         public void Assign(AppearanceOptions o)
         {
-            UseBackColor = o.UseBackColor; UseForeColor = o.UseForeColor; UseBorderColor = o.UseBorderColor;
-            UseFont = o.UseFont; UseTextOptions = o.UseTextOptions; UseImage = o.UseImage;
+            useBackColor = o.useBackColor; useForeColor = o.useForeColor; useBorderColor = o.useBorderColor;
+            useFont = o.useFont; useTextOptions = o.useTextOptions; useImage = o.useImage; Owner?.OnChanged();
         }
     }
 
     public class TextOptions
     {
-        public HorzAlignment HAlignment { get; set; }
-        public VertAlignment VAlignment { get; set; }
-        public WordWrap WordWrap { get; set; }
-        public Trimming Trimming { get; set; }
-        public HKeyPrefix HotkeyPrefix { get; set; }
-        public bool RightToLeft { get; set; }
-        public void Assign(TextOptions o) { HAlignment = o.HAlignment; VAlignment = o.VAlignment; WordWrap = o.WordWrap; Trimming = o.Trimming; HotkeyPrefix = o.HotkeyPrefix; RightToLeft = o.RightToLeft; }
+        private HorzAlignment hAlignment;
+        private VertAlignment vAlignment;
+        private WordWrap wordWrap;
+        private Trimming trimming;
+        private HKeyPrefix hotkeyPrefix;
+        private bool rightToLeft;
+        internal AppearanceObject Owner;
+        private void Set<T>(ref T field, T value) { if (Owner != null) Owner.Options.UseTextOptions = true; if (Equals(field, value)) return; field = value; Owner?.OnChanged(); }
+        public HorzAlignment HAlignment { get => hAlignment; set => Set(ref hAlignment, value); }
+        public VertAlignment VAlignment { get => vAlignment; set => Set(ref vAlignment, value); }
+        public WordWrap WordWrap { get => wordWrap; set => Set(ref wordWrap, value); }
+        public Trimming Trimming { get => trimming; set => Set(ref trimming, value); }
+        public HKeyPrefix HotkeyPrefix { get => hotkeyPrefix; set => Set(ref hotkeyPrefix, value); }
+        public bool RightToLeft { get => rightToLeft; set => Set(ref rightToLeft, value); }
+        public void Assign(TextOptions o)
+        {
+            hAlignment = o.hAlignment; vAlignment = o.vAlignment; wordWrap = o.wordWrap; trimming = o.trimming; hotkeyPrefix = o.hotkeyPrefix; rightToLeft = o.rightToLeft; Owner?.OnChanged();
+        }
     }
 
     /// <summary>Default colours and alignment a control falls back on.</summary>

@@ -43,10 +43,13 @@ namespace DevExpress.XtraEditors
             properties = CreateRepositoryItem();
             properties.OwnerEdit = this;
             properties.PropertiesChanged += (s, e) => OnPropertiesChanged();
+            new AppearanceBinder(AppearanceTarget, properties.Appearance);
             Size = new Size(100, 20);
         }
 
         protected virtual RepositoryItem CreateRepositoryItem() => new RepositoryItem();
+        /// <summary>The WinForms part that shows the appearance (the hosted box where there is one).</summary>
+        protected virtual Control AppearanceTarget => this;
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         public RepositoryItem Properties => properties;
         public virtual string EditorTypeName => GetType().Name;
@@ -135,13 +138,7 @@ namespace DevExpress.XtraEditors
 
         protected virtual void OnPropertiesChanged() => ApplyProperties();
         /// <summary>Applies the repository settings (appearance, read-only, ...) to the WinForms parts.</summary>
-        protected virtual void ApplyProperties()
-        {
-            var a = Properties.Appearance;
-            if (a.Options.UseFont || !ReferenceEquals(a.Font, DefaultFont)) Font = a.Font;
-            if (a.Options.UseForeColor && !a.ForeColor.IsEmpty) ForeColor = a.ForeColor;
-            if (a.Options.UseBackColor && !a.BackColor.IsEmpty) BackColor = a.BackColor;
-        }
+        protected virtual void ApplyProperties() { }
         protected override void OnHandleCreated(EventArgs e) { base.OnHandleCreated(e); ApplyProperties(); RefreshDisplay(); }
         public override void EndInit() => ApplyProperties();
 

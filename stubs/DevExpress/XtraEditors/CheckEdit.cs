@@ -71,6 +71,7 @@ namespace DevExpress.XtraEditors
             Size = new Size(75, 20);
         }
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemCheckEdit();
+        protected override Control AppearanceTarget => box;
         public new RepositoryItemCheckEdit Properties => (RepositoryItemCheckEdit)base.Properties;
 
         public bool Checked { get => CheckState == CheckState.Checked; set => CheckState = value ? CheckState.Checked : CheckState.Unchecked; }
@@ -96,7 +97,6 @@ namespace DevExpress.XtraEditors
             base.ApplyProperties();
             box.Text = Properties.Caption;
             box.Enabled = !Properties.ReadOnly && Enabled;
-            box.Font = Font;
             var h = Properties.GlyphAlignment;
             box.CheckAlign = h == HorzAlignment.Far ? ContentAlignment.MiddleRight : h == HorzAlignment.Center ? ContentAlignment.MiddleCenter : ContentAlignment.MiddleLeft;
         }

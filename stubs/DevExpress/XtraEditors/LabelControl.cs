@@ -23,7 +23,7 @@ namespace DevExpress.XtraEditors
         public void EndInit() { }
         private LabelAutoSizeMode autoSizeMode;
         private string toolTip = "";
-        public LabelControl() { AutoSize = true; }
+        public LabelControl() { AutoSize = true; new AppearanceBinder(this, Appearance, ApplyTextOptions); }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public AppearanceObject AppearanceHovered { get; } = new AppearanceObject();
         public AppearanceObject AppearancePressed { get; } = new AppearanceObject();
@@ -54,12 +54,8 @@ namespace DevExpress.XtraEditors
         public virtual Size CalcBestSize() => GetPreferredSize(new Size(autoSizeMode == LabelAutoSizeMode.Vertical ? Width : 0, 0));
         protected void RaiseHyperlinkClick(HyperlinkClickEventArgs e) => HyperlinkClick?.Invoke(this, e);
 
-        protected override void OnHandleCreated(EventArgs e)
+        private void ApplyTextOptions()
         {
-            base.OnHandleCreated(e);
-            if (Appearance.Options.UseFont || !ReferenceEquals(Appearance.Font, DefaultFont)) Font = Appearance.Font;
-            if (!Appearance.ForeColor.IsEmpty) ForeColor = Appearance.ForeColor;
-            if (Appearance.Options.UseBackColor && !Appearance.BackColor.IsEmpty) BackColor = Appearance.BackColor;
             if (Appearance.Options.UseTextOptions)
             {
                 var h = Appearance.TextOptions.HAlignment; var v = Appearance.TextOptions.VAlignment;

@@ -12,6 +12,7 @@ namespace DevExpress.XtraEditors
     public class PanelControl : Panel, ISupportInitialize
     {
         private BorderStyles borderStyle;
+        public PanelControl() { new AppearanceBinder(this, Appearance); }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
         public IStyleController StyleController { get; set; }
@@ -26,13 +27,7 @@ namespace DevExpress.XtraEditors
             set { borderStyle = value; base.BorderStyle = value == BorderStyles.NoBorder ? System.Windows.Forms.BorderStyle.None : System.Windows.Forms.BorderStyle.FixedSingle; }
         }
         public void BeginInit() { }
-        public virtual void EndInit()
-        {
-            if (Appearance.Options.UseBackColor && !Appearance.BackColor.IsEmpty) BackColor = Appearance.BackColor;
-            if (Appearance.Options.UseForeColor && !Appearance.ForeColor.IsEmpty) ForeColor = Appearance.ForeColor;
-            if (Appearance.Options.UseFont) Font = Appearance.Font;
-        }
-        protected override void OnHandleCreated(EventArgs e) { base.OnHandleCreated(e); EndInit(); }
+        public virtual void EndInit() { }
     }
 
     public enum GroupElementLocation { Default, BeforeText, AfterText }
@@ -48,6 +43,7 @@ namespace DevExpress.XtraEditors
         {
             SetStyle(ControlStyles.ResizeRedraw, true);
             CustomHeaderButtons.CollectionChanged += (s, e) => RebuildHeaderButtons();
+            AppearanceCaption.Changed += (s, e) => { PerformLayout(); Invalidate(); };
         }
         /// <summary>Shows the header buttons in the caption; a click raises CustomButtonClick (and toggles a check button).</summary>
         private void RebuildHeaderButtons()
@@ -98,22 +94,18 @@ namespace DevExpress.XtraEditors
 
     public class SidePanel : Panel, ISupportInitialize
     {
+        public SidePanel() { new AppearanceBinder(this, Appearance); }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public int BorderThickness { get; set; } = 1;
         public bool AllowResize { get; set; } = true;
         public bool AllowSnap { get; set; }
         public void BeginInit() { }
         public void EndInit() { }
-        protected override void OnHandleCreated(EventArgs e)
-        {
-            base.OnHandleCreated(e);
-            if (Appearance.Options.UseBackColor && !Appearance.BackColor.IsEmpty) BackColor = Appearance.BackColor;
-        }
     }
 
     public class XtraScrollableControl : ScrollableControl, ISupportInitialize
     {
-        public XtraScrollableControl() { AutoScroll = true; }
+        public XtraScrollableControl() { AutoScroll = true; new AppearanceBinder(this, Appearance); }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
         public bool FireScrollEventOnMouseWheel { get; set; }

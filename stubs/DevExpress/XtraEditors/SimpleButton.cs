@@ -23,7 +23,7 @@ namespace DevExpress.XtraEditors
     public class SimpleButton : Button
     {
         private string toolTip = "";
-        public SimpleButton() { UseVisualStyleBackColor = true; }
+        public SimpleButton() { UseVisualStyleBackColor = true; new AppearanceBinder(this, Appearance, () => { if (ImageOptions.Image != null && Image == null) Image = ImageOptions.Image; }); }
         public SimpleButtonImageOptions ImageOptions { get; } = new SimpleButtonImageOptions();
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public AppearanceObject AppearanceHovered { get; } = new AppearanceObject();
@@ -47,15 +47,6 @@ namespace DevExpress.XtraEditors
         public ImageLocation ImageLocation { get => ImageOptions.Location; set => ImageOptions.Location = value; }
         public virtual Size CalcBestSize() => GetPreferredSize(Size.Empty);
 
-        /// <summary>Brings the appearance set on the button to the WinForms button before it shows.</summary>
-        protected override void OnHandleCreated(EventArgs e)
-        {
-            base.OnHandleCreated(e);
-            if (Appearance.Options.UseFont || !ReferenceEquals(Appearance.Font, DefaultFont)) Font = Appearance.Font;
-            if (Appearance.Options.UseForeColor && !Appearance.ForeColor.IsEmpty) ForeColor = Appearance.ForeColor;
-            if (Appearance.Options.UseBackColor && !Appearance.BackColor.IsEmpty) BackColor = Appearance.BackColor;
-            if (ImageOptions.Image != null && Image == null) Image = ImageOptions.Image;
-        }
     }
 
     public class CheckButton : SimpleButton

@@ -41,6 +41,7 @@ namespace DevExpress.XtraEditors
         public new RepositoryItemTextEdit Properties => (RepositoryItemTextEdit)base.Properties;
         /// <summary>The TextBox that takes the typing.</summary>
         public TextBox MaskBox => box;
+        protected override Control AppearanceTarget => box;
         public Control Editor => box;
 
         public override string Text { get => box.Text; set => box.Text = value ?? ""; }
@@ -104,19 +105,16 @@ namespace DevExpress.XtraEditors
             box.UseSystemPasswordChar = p.UseSystemPasswordChar;
             box.PasswordChar = p.PasswordChar;
             box.CharacterCasing = p.CharacterCasing;
-            box.Font = Font;
             var h = p.Appearance.TextOptions.HAlignment;
             box.TextAlign = h == HorzAlignment.Center ? HorizontalAlignment.Center : h == HorzAlignment.Far ? HorizontalAlignment.Right : HorizontalAlignment.Left;
-            if (p.Appearance.Options.UseForeColor && !p.Appearance.ForeColor.IsEmpty) box.ForeColor = p.Appearance.ForeColor;
-            if (p.Appearance.Options.UseBackColor && !p.Appearance.BackColor.IsEmpty) box.BackColor = p.Appearance.BackColor;
             if (string.IsNullOrEmpty(ToolTip) == false) SharedTips.SetToolTip(box, ToolTip);
         }
 
         protected override void OnGotFocus(EventArgs e) { base.OnGotFocus(e); if (!box.Focused && box.CanFocus) box.Focus(); }
         protected override void OnEnabledChanged(EventArgs e) { base.OnEnabledChanged(e); box.Enabled = Enabled; }
-        protected override void OnBackColorChanged(EventArgs e) { base.OnBackColorChanged(e); box.BackColor = BackColor; }
-        protected override void OnForeColorChanged(EventArgs e) { base.OnForeColorChanged(e); box.ForeColor = ForeColor; }
-        protected override void OnFontChanged(EventArgs e) { base.OnFontChanged(e); box.Font = Font; }
+        /// <summary>Colours belong to the text box (a TextBox keeps its own, not the parent's).</summary>
+        public override Color BackColor { get => box.BackColor; set => box.BackColor = value; }
+        public override Color ForeColor { get => box.ForeColor; set => box.ForeColor = value; }
         protected override void OnRightToLeftChanged(EventArgs e) { base.OnRightToLeftChanged(e); box.RightToLeft = RightToLeft; }
         protected override void SetBoundsCore(int x, int y, int width, int height, BoundsSpecified specified)
         {

@@ -26,6 +26,7 @@ namespace DevExpress.XtraEditors
 
     public class XtraForm : Form
     {
+        public XtraForm() { new AppearanceBinder(this, Appearance); }
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
         public FormIconOptions IconOptions { get; } = new FormIconOptions();
         public FormAppearance Appearance { get; } = new FormAppearance();
@@ -46,23 +47,15 @@ namespace DevExpress.XtraEditors
             if (IconOptions.Icon != null) Icon = IconOptions.Icon;
             else if (IconOptions.Image is Bitmap bmp) { try { Icon = Icon.FromHandle(bmp.GetHicon()); } catch (Exception) { } }
             ShowIcon = IconOptions.ShowIcon;
-            if (Appearance.Options.UseBackColor && !Appearance.BackColor.IsEmpty) BackColor = Appearance.BackColor;
-            if (Appearance.Options.UseForeColor && !Appearance.ForeColor.IsEmpty) ForeColor = Appearance.ForeColor;
-            if (Appearance.Options.UseFont) Font = Appearance.Font;
         }
     }
 
     public class XtraUserControl : UserControl
     {
+        public XtraUserControl() { new AppearanceBinder(this, Appearance); }
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public string HtmlText { get; set; }
-        protected override void OnHandleCreated(EventArgs e)
-        {
-            base.OnHandleCreated(e);
-            if (Appearance.Options.UseBackColor && !Appearance.BackColor.IsEmpty) BackColor = Appearance.BackColor;
-            if (Appearance.Options.UseFont) Font = Appearance.Font;
-        }
     }
 
     public static class WindowsFormsSettings

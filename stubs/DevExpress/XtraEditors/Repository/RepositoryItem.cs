@@ -34,6 +34,7 @@ namespace DevExpress.XtraEditors.Repository
         public ExportMode ExportMode { get; set; }
         public virtual string EditorTypeName => GetType().Name.Replace("RepositoryItem", "");
 
+        public RepositoryItem() { Appearance.Changed += (s, e) => OnPropertiesChanged(); }
         public event EventHandler PropertiesChanged;
         public event EventHandler EditValueChanged;
         public event ChangingEventHandler EditValueChanging;
