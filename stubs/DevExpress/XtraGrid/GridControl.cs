@@ -176,8 +176,9 @@ namespace DevExpress.XtraGrid
                 if (grid.RowCount != count)
                 {
                     if (inplace != null && editRow >= count) CloseInplaceEditor(false);
-                    try { grid.RowCount = count; }
-                    catch (InvalidOperationException) { grid.CurrentCell = null; grid.RowCount = count; }
+                    // Dropping rows one by one is slow, so fewer rows start from an empty grid.
+                    try { if (count < grid.RowCount) grid.Rows.Clear(); grid.RowCount = count; }
+                    catch (InvalidOperationException) { grid.CurrentCell = null; grid.Rows.Clear(); grid.RowCount = count; }
                 }
                 grid.Invalidate();
             }

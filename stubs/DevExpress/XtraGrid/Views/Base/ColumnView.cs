@@ -20,6 +20,7 @@ namespace DevExpress.XtraGrid.Views.Base
         PropertyDescriptorCollection props = PropertyDescriptorCollection.Empty;
         List<int> rows = new List<int>();
         bool dirty = true;
+        readonly HashSet<int> changedItems = new HashSet<int>();
         int focusedRowHandle = GridControl.InvalidRowHandle;
         int focusedListIndex = -1;
         GridColumn focusedColumn;
@@ -107,7 +108,8 @@ namespace DevExpress.XtraGrid.Views.Base
             if (e.ListChangedType == ListChangedType.PropertyDescriptorAdded || e.ListChangedType == ListChangedType.PropertyDescriptorDeleted || e.ListChangedType == ListChangedType.PropertyDescriptorChanged)
                 props = ListBindingHelper.GetListItemProperties(list);
             // A changed value moves no row unless the rows are filtered or sorted.
-            if (e.ListChangedType != ListChangedType.ItemChanged || OrdersRows) dirty = true;
+            if (e.ListChangedType != ListChangedType.ItemChanged) dirty = true;
+            else if (OrdersRows && !dirty) changedItems.Add(e.NewIndex);
             if (!IsLocked) GridControl?.ScheduleSync();
         }
 
@@ -134,10 +136,10 @@ namespace DevExpress.XtraGrid.Views.Base
         // ---- rows ----
         void EnsureRows()
         {
-            if (!dirty) return;
-            dirty = false;
+            if (!dirty && changedItems.Count == 0) return;
             int oldCount = rows.Count, oldFocus = focusedRowHandle;
-            rows = BuildRows();
+            if (dirty) { rows = BuildRows(); changedItems.Clear(); } else ApplyItemChanges();
+            dirty = false;
             int idx = focusedListIndex >= 0 ? rows.IndexOf(focusedListIndex) : -1;
             if (idx < 0 && rows.Count > 0) idx = focusedRowHandle >= 0 ? Math.Min(focusedRowHandle, rows.Count - 1) : 0;
             if (focusedRowHandle == GridControl.NewItemRowHandle) { if (oldCount != rows.Count) RowCountChanged?.Invoke(this, EventArgs.Empty); return; }
@@ -155,42 +157,77 @@ namespace DevExpress.XtraGrid.Views.Base
         {
             var result = new List<int>();
             if (list == null) return result;
-            var filter = ActiveFilterEnabled ? activeFilter : null;
-            var columnFilters = Columns.Cast<GridColumn>().Where(c => c.FilterInfo.FilterCriteria != null).Select(c => c.FilterInfo.FilterCriteria).ToList();
+            var filters = RowFilters();
             string find = (findFilterText ?? "").Trim();
-            for (int i = 0; i < list.Count; i++)
-            {
-                object item = list[i];
-                bool visible = true;
-                Func<string, object> getter = f => GetListValue(i, item, f);
-                if (filter != null && !CriteriaEvaluator.Fit(filter, getter)) visible = false;
-                if (visible) foreach (var cf in columnFilters) if (!CriteriaEvaluator.Fit(cf, getter)) { visible = false; break; }
-                if (visible && find.Length > 0) visible = MatchesFind(i, item, find);
-                if (CustomRowFilter != null)
-                {
-                    var e = new RowFilterEventArgs(i, visible);
-                    CustomRowFilter(this, e);
-                    if (e.Handled) visible = e.Visible;
-                }
-                if (visible) result.Add(i);
-            }
-            var sortCols = Columns.Cast<GridColumn>().Where(c => c.GroupIndex >= 0).OrderBy(c => c.GroupIndex)
-                .Concat(Columns.Cast<GridColumn>().Where(c => c.GroupIndex < 0 && c.SortOrder != ColumnSortOrder.None).OrderBy(c => c.SortIndex)).ToList();
+            for (int i = 0; i < list.Count; i++) if (IsRowShown(i, filters, find)) result.Add(i);
+            var sortCols = SortColumns();
             if (sortCols.Count > 0)
             {
-                var keyed = result.Select((li, pos) => new { li, pos }).ToList();
-                keyed.Sort((a, b) =>
-                {
-                    foreach (var c in sortCols)
-                    {
-                        int r = CompareValues(GetListValue(a.li, list[a.li], c), GetListValue(b.li, list[b.li], c));
-                        if (r != 0) return c.SortOrder == ColumnSortOrder.Descending ? -r : r;
-                    }
-                    return a.pos.CompareTo(b.pos);
-                });
-                result = keyed.Select(k => k.li).ToList();
+                // Keys are read once per row; equal keys keep the source order.
+                var keys = result.ToDictionary(li => li, li => sortCols.Select(c => GetListValue(li, list[li], c)).ToArray());
+                result.Sort((a, b) => CompareKeys(keys[a], keys[b], sortCols, a, b));
             }
             return result;
+        }
+
+        List<CriteriaOperator> RowFilters()
+        {
+            var result = Columns.Cast<GridColumn>().Where(c => c.FilterInfo.FilterCriteria != null).Select(c => c.FilterInfo.FilterCriteria).ToList();
+            if (ActiveFilterEnabled && !ReferenceEquals(activeFilter, null)) result.Insert(0, activeFilter);
+            return result;
+        }
+
+        bool IsRowShown(int i, List<CriteriaOperator> filters, string find)
+        {
+            object item = list[i];
+            bool visible = true;
+            Func<string, object> getter = f => GetListValue(i, item, f);
+            foreach (var cf in filters) if (!CriteriaEvaluator.Fit(cf, getter)) { visible = false; break; }
+            if (visible && find.Length > 0) visible = MatchesFind(i, item, find);
+            if (CustomRowFilter != null)
+            {
+                var e = new RowFilterEventArgs(i, visible);
+                CustomRowFilter(this, e);
+                if (e.Handled) visible = e.Visible;
+            }
+            return visible;
+        }
+
+        List<GridColumn> SortColumns() => Columns.Cast<GridColumn>().Where(c => c.GroupIndex >= 0).OrderBy(c => c.GroupIndex)
+            .Concat(Columns.Cast<GridColumn>().Where(c => c.GroupIndex < 0 && c.SortOrder != ColumnSortOrder.None).OrderBy(c => c.SortIndex)).ToList();
+
+        static int CompareKeys(object[] a, object[] b, List<GridColumn> sortCols, int ia, int ib)
+        {
+            for (int k = 0; k < sortCols.Count; k++)
+            {
+                int r = CompareValues(a[k], b[k]);
+                if (r != 0) return sortCols[k].SortOrder == ColumnSortOrder.Descending ? -r : r;
+            }
+            return ia.CompareTo(ib);
+        }
+
+        /// <summary>Re-places only the rows whose values changed: each leaves its place and, when still shown, goes where its keys sort.</summary>
+        void ApplyItemChanges()
+        {
+            var filters = RowFilters();
+            string find = (findFilterText ?? "").Trim();
+            var sortCols = SortColumns();
+            object[] Key(int li) => sortCols.Select(c => GetListValue(li, list[li], c)).ToArray();
+            foreach (int li in changedItems)
+            {
+                int pos = rows.IndexOf(li);
+                if (pos >= 0) rows.RemoveAt(pos);
+                if (li < 0 || li >= list.Count || !IsRowShown(li, filters, find)) continue;
+                var key = Key(li);
+                int lo = 0, hi = rows.Count;
+                while (lo < hi)
+                {
+                    int mid = (lo + hi) / 2;
+                    if (CompareKeys(key, Key(rows[mid]), sortCols, li, rows[mid]) < 0) hi = mid; else lo = mid + 1;
+                }
+                rows.Insert(lo, li);
+            }
+            changedItems.Clear();
         }
 
         bool MatchesFind(int listIndex, object item, string find)
