@@ -9,9 +9,3 @@ namespace DevExpress.XtraEditors.DXErrorProvider
     public enum ErrorType { None, Default, Information, Warning, Critical, User1, User2, User3, User4, User5, User6, User7, User8, User9 }
 }
 
-namespace DevExpress.XtraEditors
-{
-    public enum TileItemBorderVisibility { Auto, Always, Never }
-    public enum TileControlScrollMode { Default, ScrollBar, ScrollButtons, None, Touch }
-}
-
