@@ -24,6 +24,7 @@ namespace DevExpress.XtraGrid
         readonly DataGridView grid;
         readonly Label footer;
         readonly TextBox findBox;
+        readonly Panel filterRow = new Panel { Dock = DockStyle.Top, Height = 22, Visible = false };
         BaseView mainView;
         object dataSource;
         int updateLock, syncing;
@@ -42,6 +43,7 @@ namespace DevExpress.XtraGrid
             findBox = new TextBox { Dock = DockStyle.Top, Visible = false };
             Controls.Add(grid);
             Controls.Add(footer);
+            Controls.Add(filterRow);
             Controls.Add(findBox);
             ViewCollection = new ViewRepositoryCollection(this);
             LevelTree = new GridLevelTree(this);
@@ -170,6 +172,8 @@ namespace DevExpress.XtraGrid
                         .Where(s => s.SummaryType != DevExpress.Data.SummaryItemType.None).Select(s => c.GetCaption() + ": " + s.GetDisplayText(s.SummaryValue))));
                 }
                 findBox.Visible = cv.OptionsFind.AlwaysVisible || (gv?.IsFindPanelVisible ?? false);
+                filterRow.Visible = gv != null && gv.OptionsView.ShowAutoFilterRow;
+                if (filterRow.Visible) LayoutFilterRow();
                 bool allowAdd = gv != null && gv.OptionsView.NewItemRowPosition != NewItemRowPosition.None && editable && cv.OptionsBehavior.AllowAddRows;
                 hasNewItemRow = allowAdd;
                 int count = cv.RowCount + (allowAdd ? 1 : 0);
@@ -184,6 +188,47 @@ namespace DevExpress.XtraGrid
             }
             finally { syncing--; }
             SyncFocus();
+        }
+
+        // ---- auto filter row: a text box over each shown column; typing filters that column ----
+        void LayoutFilterRow()
+        {
+            while (filterRow.Controls.Count > shownColumns.Count) filterRow.Controls.RemoveAt(filterRow.Controls.Count - 1);
+            for (int i = 0; i < shownColumns.Count; i++)
+            {
+                if (filterRow.Controls.Count <= i)
+                {
+                    var tb = new TextBox { BorderStyle = BorderStyle.FixedSingle };
+                    tb.TextChanged += (s, e) => ApplyAutoFilter((GridColumn)((TextBox)s).Tag, ((TextBox)s).Text);
+                    filterRow.Controls.Add(tb);
+                }
+                var box = (TextBox)filterRow.Controls[i];
+                var c = shownColumns[i];
+                box.Tag = c;
+                box.Enabled = c.OptionsFilter.AllowAutoFilter && c.OptionsFilter.AllowFilter;
+                var r = grid.GetColumnDisplayRectangle(i, false);
+                box.Visible = r.Width > 0;
+                box.SetBounds(r.X, 0, r.Width, filterRow.Height);
+            }
+        }
+
+        void ApplyAutoFilter(GridColumn c, string text)
+        {
+            if (c == null || syncing > 0) return;
+            if (string.IsNullOrWhiteSpace(text)) { c.FilterInfo = new ColumnFilterInfo(); return; }
+            var prop = new DevExpress.Data.Filtering.OperandProperty(c.FieldName);
+            var value = new DevExpress.Data.Filtering.OperandValue(text.Trim());
+            DevExpress.Data.Filtering.CriteriaOperator criteria;
+            switch (c.OptionsFilter.AutoFilterCondition)
+            {
+                case AutoFilterCondition.Equals: criteria = new DevExpress.Data.Filtering.BinaryOperator(prop, value, DevExpress.Data.Filtering.BinaryOperatorType.Equal); break;
+                case AutoFilterCondition.Like: case AutoFilterCondition.BeginsWith: criteria = new DevExpress.Data.Filtering.FunctionOperator(DevExpress.Data.Filtering.FunctionOperatorType.StartsWith, prop, value); break;
+                case AutoFilterCondition.EndsWith: criteria = new DevExpress.Data.Filtering.FunctionOperator(DevExpress.Data.Filtering.FunctionOperatorType.EndsWith, prop, value); break;
+                case AutoFilterCondition.Greater: criteria = new DevExpress.Data.Filtering.BinaryOperator(prop, value, DevExpress.Data.Filtering.BinaryOperatorType.Greater); break;
+                case AutoFilterCondition.Less: criteria = new DevExpress.Data.Filtering.BinaryOperator(prop, value, DevExpress.Data.Filtering.BinaryOperatorType.Less); break;
+                default: criteria = new DevExpress.Data.Filtering.FunctionOperator(DevExpress.Data.Filtering.FunctionOperatorType.Contains, prop, value); break;
+            }
+            c.FilterInfo = new ColumnFilterInfo(criteria);
         }
 
         internal void SyncFocus()
@@ -422,6 +467,9 @@ namespace DevExpress.XtraGrid
                 OnMouseDown(e);
                 if (e.Button == MouseButtons.Right) ShowViewMenu(e.Location);
             };
+            grid.ColumnWidthChanged += (s, e) => { if (filterRow.Visible) LayoutFilterRow(); };
+            grid.Scroll += (s, e) => { if (filterRow.Visible && e.ScrollOrientation == ScrollOrientation.HorizontalScroll) LayoutFilterRow(); };
+            grid.Resize += (s, e) => { if (filterRow.Visible) LayoutFilterRow(); };
             grid.MouseWheel += (s, e) => { mainView?.RaiseMouseWheel(e); OnMouseWheel(e); };
             grid.Scroll += (s, e) => { if (e.ScrollOrientation == ScrollOrientation.VerticalScroll) (mainView as GridView)?.RaiseTopRowChanged(grid.FirstDisplayedScrollingRowIndex); };
             grid.CellErrorTextNeeded += (s, e) => { if (mainView is GridView gv && e.RowIndex >= 0) e.ErrorText = gv.GetCellError(e.RowIndex, ColumnAt(e.ColumnIndex)); };
