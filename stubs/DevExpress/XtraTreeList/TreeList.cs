@@ -307,8 +307,9 @@ namespace DevExpress.XtraTreeList
         public void ShowEditor() { var e = new CancelEventArgs(); ShowingEditor?.Invoke(this, e); }
         public void CloseEditor() { }
         public void PostEditor() { }
-        public void HideFindPanel() { findBox.Visible = false; ApplyFindFilter(""); }
-        public void ShowFindPanel() { findBox.Visible = true; }
+        bool findShown;
+        public void HideFindPanel() { findShown = false; findBox.Visible = OptionsFind.AlwaysVisible; ApplyFindFilter(""); }
+        public void ShowFindPanel() { findShown = true; findBox.Visible = true; }
         public void ShowCustomization() { }
         public Form CustomizationForm => null;
 
@@ -403,6 +404,7 @@ namespace DevExpress.XtraTreeList
                 view.BeginUpdate();
                 view.Nodes.Clear();
                 view.CheckBoxes = OptionsView.ShowCheckBoxes;
+                findBox.Visible = findShown || OptionsFind.AlwaysVisible;
                 foreach (var n in Nodes) AddShown(view.Nodes, n);
                 if (focused?.shown != null) view.SelectedNode = focused.shown;
                 view.EndUpdate();
