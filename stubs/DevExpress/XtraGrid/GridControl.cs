@@ -88,7 +88,8 @@ namespace DevExpress.XtraGrid
                 DataSourceChanged?.Invoke(this, EventArgs.Empty);
             }
         }
-        public string DataMember { get; set; } = "";
+        string dataMember = "";
+        public string DataMember { get => dataMember; set { dataMember = value ?? ""; if (dataSource != null) (mainView as ColumnView)?.SetDataSource(dataSource); } }
         public event EventHandler DataSourceChanged;
 
         public void BeginInit() { updateLock++; }
