@@ -79,7 +79,7 @@ namespace DevExpress.XtraGrid
 
         public object DataSource
         {
-            get => dataSource ?? (mainView as ColumnView)?.DataSource;
+            get => (mainView as ColumnView)?.DataSource ?? dataSource;
             set
             {
                 dataSource = value;
