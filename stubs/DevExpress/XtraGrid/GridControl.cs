@@ -558,6 +558,7 @@ namespace DevExpress.XtraGrid
             inplace = editor; editRow = row; editCol = c;
             grid.Controls.Add(editor);
             editor.KeyDown += OnInplaceKeyDown;
+            editor.EditValueChanged += (s, e) => { if (inplace == editor) cv.RaiseCellValueChanging(editRow, editCol, editor.EditValue); };
             editor.Leave += (s, e) => CloseInplaceEditor(true);
             editor.Focus();
             if (firstChar.HasValue && editor.Controls.Count > 0 && editor.Controls[0] is TextBoxBase tb) { tb.Text = firstChar.Value.ToString(); tb.SelectionStart = tb.Text.Length; }
@@ -606,8 +607,18 @@ namespace DevExpress.XtraGrid
         void OnInplaceKeyDown(object sender, KeyEventArgs e)
         {
             EditorKeyDown?.Invoke(this, e);
+            // Keys the editor does not use itself also reach the view's KeyDown, as in the grid.
+            if (!e.Handled && (e.KeyCode == Keys.Enter || e.KeyCode == Keys.Tab || e.KeyCode == Keys.Escape || e.KeyCode == Keys.Up || e.KeyCode == Keys.Down))
+                mainView?.RaiseKeyDown(e);
             if (e.Handled) return;
             if (e.KeyCode == Keys.Escape) { CloseInplaceEditor(false); e.Handled = true; }
+            else if ((e.KeyCode == Keys.Up || e.KeyCode == Keys.Down) && !(sender is DevExpress.XtraEditors.PopupBaseEdit))
+            {
+                int row = editRow + (e.KeyCode == Keys.Up ? -1 : 1), col = shownColumns.IndexOf(editCol);
+                if (!CloseInplaceEditor(true)) return;
+                e.Handled = true;
+                if (row >= 0 && row < grid.RowCount && col >= 0) grid.CurrentCell = grid.Rows[row].Cells[col];
+            }
             else if (e.KeyCode == Keys.Enter || e.KeyCode == Keys.Tab)
             {
                 int row = editRow, col = shownColumns.IndexOf(editCol);

@@ -400,7 +400,6 @@ namespace DevExpress.XtraGrid.Views.Base
             int i = ListIndex(rowHandle);
             if (i < 0 || column == null) return;
             object item = list[i];
-            CellValueChanging?.Invoke(this, new CellValueChangedEventArgs(rowHandle, column, value));
             if (column.UnboundType == UnboundColumnType.Bound && GetFieldType(column.FieldName) != null)
             {
                 if (item is DataRowView drv) drv.Row[column.FieldName] = value ?? DBNull.Value;
@@ -599,6 +598,7 @@ namespace DevExpress.XtraGrid.Views.Base
         public void HideEditor() => GridControl?.CloseInplaceEditor(false);
         public void CloseEditor() => GridControl?.CloseInplaceEditor(true);
         public bool PostEditor() => GridControl?.PostInplaceEditor() ?? true;
+        internal void RaiseCellValueChanging(int rowHandle, GridColumn column, object value) => CellValueChanging?.Invoke(this, new CellValueChangedEventArgs(rowHandle, column, value));
         internal bool RaiseShowingEditor() { var e = new CancelEventArgs(); ShowingEditor?.Invoke(this, e); return !e.Cancel; }
         internal void RaiseShownEditor() { editing = true; ShownEditor?.Invoke(this, EventArgs.Empty); }
         internal void RaiseHiddenEditor() { editing = false; HiddenEditor?.Invoke(this, EventArgs.Empty); }
