@@ -274,7 +274,15 @@ namespace DevExpress.XtraTreeList
             var old = focused;
             focused = node;
             if (node != null) for (var p = node.ParentNode; p != null; p = p.ParentNode) p.SetExpanded(true);
-            if (syncing == 0) { RefreshShown(); }
+            if (syncing == 0)
+            {
+                if (node?.shown != null && node.shown.TreeView == view && !refreshPending)
+                {
+                    syncing++;
+                    try { node.shown.EnsureVisible(); view.SelectedNode = node.shown; } finally { syncing--; }
+                }
+                else RefreshShown();
+            }
             FocusedNodeChanged?.Invoke(this, new FocusedNodeChangedEventArgs(old, node));
         }
         public object GetFocusedRowCellValue(TreeListColumn column) => GetNodeValue(focused, column);
