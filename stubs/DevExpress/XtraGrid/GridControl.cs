@@ -29,6 +29,7 @@ namespace DevExpress.XtraGrid
         object dataSource;
         int updateLock, syncing;
         bool hasNewItemRow;
+        int hoverRow = -2, hoverCol = -2;
 
         public GridControl()
         {
@@ -480,7 +481,18 @@ namespace DevExpress.XtraGrid
                 gv.RaiseCustomDrawEmptyForeground(new DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs(e.Graphics, GetRowsArea(), new AppearanceObject()));
             };
             grid.MouseUp += (s, e) => { mainView?.RaiseMouseUp(e); OnMouseUp(e); };
-            grid.MouseMove += (s, e) => { mainView?.RaiseMouseMove(e); OnMouseMove(e); };
+            grid.MouseMove += (s, e) =>
+            {
+                mainView?.RaiseMouseMove(e);
+                OnMouseMove(e);
+                // The tooltip controller is asked once per hovered cell, with the point in the grid's coordinates.
+                var h = grid.HitTest(e.X, e.Y);
+                if (ToolTipController != null && (h.RowIndex != hoverRow || h.ColumnIndex != hoverCol))
+                {
+                    hoverRow = h.RowIndex; hoverCol = h.ColumnIndex;
+                    ToolTipController.RequestInfo(this, e.Location);
+                }
+            };
             grid.Click += (s, e) => { mainView?.RaiseClick(); OnClick(e); };
             grid.DoubleClick += (s, e) => { mainView?.RaiseDoubleClick(); OnDoubleClick(e); };
             grid.MouseDoubleClick += (s, e) => OnMouseDoubleClick(e);
