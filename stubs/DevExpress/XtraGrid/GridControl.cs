@@ -85,7 +85,6 @@ namespace DevExpress.XtraGrid
             {
                 dataSource = value;
                 (mainView as ColumnView)?.SetDataSource(value);
-                foreach (var v in ViewCollection.OfType<ColumnView>()) if (v != mainView && v.SourceView == null && v.DataSource == null) { }
                 DataSourceChanged?.Invoke(this, EventArgs.Empty);
             }
         }
@@ -310,20 +309,33 @@ namespace DevExpress.XtraGrid
             return result;
         }
 
-        internal GridHitInfo CalcHitInfo(Point p)
+        /// <summary>What lies under a point given in the grid control's coordinates.</summary>
+        internal GridHitInfo CalcHitInfo(Point p) => HitGrid(new Point(p.X - grid.Left, p.Y - grid.Top));
+
+        GridHitInfo HitGrid(Point p)
         {
             var h = grid.HitTest(p.X, p.Y);
+            int row = hasNewItemRow && h.RowIndex == View?.RowCount ? NewItemRowHandle : h.RowIndex;
             GridColumn col = h.ColumnIndex >= 0 && h.ColumnIndex < shownColumns.Count ? shownColumns[h.ColumnIndex] : null;
             switch (h.Type)
             {
-                case DataGridViewHitTestType.Cell: return new GridHitInfo(GridHitTest.RowCell, h.RowIndex, col, p);
-                case DataGridViewHitTestType.RowHeader: return new GridHitInfo(GridHitTest.RowIndicator, h.RowIndex, null, p);
+                case DataGridViewHitTestType.Cell: return new GridHitInfo(GridHitTest.RowCell, row, col, p);
+                case DataGridViewHitTestType.RowHeader: return new GridHitInfo(GridHitTest.RowIndicator, row, null, p);
                 case DataGridViewHitTestType.ColumnHeader: return new GridHitInfo(GridHitTest.Column, InvalidRowHandle, col, p);
                 case DataGridViewHitTestType.TopLeftHeader: return new GridHitInfo(GridHitTest.ColumnPanel, InvalidRowHandle, null, p);
                 case DataGridViewHitTestType.HorizontalScrollBar: return new GridHitInfo(GridHitTest.HScrollBar, InvalidRowHandle, null, p);
                 case DataGridViewHitTestType.VerticalScrollBar: return new GridHitInfo(GridHitTest.VScrollBar, InvalidRowHandle, null, p);
             }
             return new GridHitInfo(GridHitTest.EmptyRow, InvalidRowHandle, null, p);
+        }
+
+        /// <summary>Mouse arguments of the inner grid, moved into the grid control's coordinates (the views' events carry these).</summary>
+        DXMouseEventArgs ToControl(MouseEventArgs e) => new DXMouseEventArgs(e.Button, e.Clicks, e.X + grid.Left, e.Y + grid.Top, e.Delta);
+        DXMouseEventArgs ToControl(EventArgs e, int clicks)
+        {
+            if (e is MouseEventArgs m) return ToControl(m);
+            var p = PointToClient(MousePosition);
+            return new DXMouseEventArgs(MouseButtons.Left, clicks, p.X, p.Y, 0);
         }
 
         GridColumn ColumnAt(int index) => index >= 0 && index < shownColumns.Count ? shownColumns[index] : null;
@@ -457,22 +469,24 @@ namespace DevExpress.XtraGrid
             grid.CellMouseClick += (s, e) =>
             {
                 if (!(mainView is GridView gv) || e.RowIndex < 0) return;
-                var me = new MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta);
-                var hit = CalcHitInfo(grid.PointToClient(Cursor.Position));
+                var gp = grid.PointToClient(Cursor.Position);
+                var me = ToControl(new MouseEventArgs(e.Button, e.Clicks, gp.X, gp.Y, e.Delta));
+                var hit = HitGrid(gp);
                 var c = ColumnAt(e.ColumnIndex);
                 if (c != null) gv.RaiseRowCellClick(new RowCellClickEventArgs(me, e.RowIndex, c, gv.GetRowCellValue(e.RowIndex, c), hit));
                 gv.RaiseRowClick(new RowClickEventArgs(me, e.RowIndex, hit));
             };
             grid.MouseDown += (s, e) =>
             {
-                mainView?.RaiseMouseDown(e);
-                OnMouseDown(e);
-                if (e.Button == MouseButtons.Right) ShowViewMenu(e.Location);
+                var de = ToControl(e);
+                mainView?.RaiseMouseDown(de);
+                OnMouseDown(de);
+                if (!de.Handled && e.Button == MouseButtons.Right) ShowViewMenu(e.Location);
             };
             grid.ColumnWidthChanged += (s, e) => { if (filterRow.Visible) LayoutFilterRow(); };
             grid.Scroll += (s, e) => { if (filterRow.Visible && e.ScrollOrientation == ScrollOrientation.HorizontalScroll) LayoutFilterRow(); };
             grid.Resize += (s, e) => { if (filterRow.Visible) LayoutFilterRow(); };
-            grid.MouseWheel += (s, e) => { mainView?.RaiseMouseWheel(e); OnMouseWheel(e); };
+            grid.MouseWheel += (s, e) => { var de = ToControl(e); mainView?.RaiseMouseWheel(de); OnMouseWheel(de); };
             grid.Scroll += (s, e) => { if (e.ScrollOrientation == ScrollOrientation.VerticalScroll) (mainView as GridView)?.RaiseTopRowChanged(grid.FirstDisplayedScrollingRowIndex); };
             grid.CellErrorTextNeeded += (s, e) => { if (mainView is GridView gv && e.RowIndex >= 0) e.ErrorText = gv.GetCellError(e.RowIndex, ColumnAt(e.ColumnIndex)); };
             grid.Paint += (s, e) =>
@@ -480,21 +494,22 @@ namespace DevExpress.XtraGrid
                 if (!(mainView is GridView gv) || !gv.HasEmptyForeground || gv.RowCount > 0) return;
                 gv.RaiseCustomDrawEmptyForeground(new DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs(e.Graphics, GetRowsArea(), new AppearanceObject()));
             };
-            grid.MouseUp += (s, e) => { mainView?.RaiseMouseUp(e); OnMouseUp(e); };
+            grid.MouseUp += (s, e) => { var de = ToControl(e); mainView?.RaiseMouseUp(de); OnMouseUp(de); };
             grid.MouseMove += (s, e) =>
             {
-                mainView?.RaiseMouseMove(e);
-                OnMouseMove(e);
-                // The tooltip controller is asked once per hovered cell, with the point in the grid's coordinates.
+                var de = ToControl(e);
+                mainView?.RaiseMouseMove(de);
+                OnMouseMove(de);
+                // The tooltip controller is asked once per hovered cell, with the point in the grid control's coordinates.
                 var h = grid.HitTest(e.X, e.Y);
                 if (ToolTipController != null && (h.RowIndex != hoverRow || h.ColumnIndex != hoverCol))
                 {
                     hoverRow = h.RowIndex; hoverCol = h.ColumnIndex;
-                    ToolTipController.RequestInfo(this, e.Location);
+                    ToolTipController.RequestInfo(this, de.Location);
                 }
             };
-            grid.Click += (s, e) => { mainView?.RaiseClick(); OnClick(e); };
-            grid.DoubleClick += (s, e) => { mainView?.RaiseDoubleClick(); OnDoubleClick(e); };
+            grid.Click += (s, e) => { var de = ToControl(e, 1); mainView?.RaiseClick(de); OnClick(de); };
+            grid.DoubleClick += (s, e) => { var de = ToControl(e, 2); mainView?.RaiseDoubleClick(de); OnDoubleClick(de); };
             grid.MouseDoubleClick += (s, e) => OnMouseDoubleClick(e);
             grid.KeyDown += OnGridKeyDown;
             grid.KeyUp += (s, e) => { mainView?.RaiseKeyUp(e); if (!e.Handled) OnKeyUp(e); };
@@ -648,11 +663,11 @@ namespace DevExpress.XtraGrid
         void ShowViewMenu(Point location)
         {
             if (!(mainView is GridView gv)) return;
-            var hit = CalcHitInfo(location);
+            var hit = HitGrid(location);
             if (hit.InRow && hit.RowHandle >= 0) gv.FocusedRowHandle = hit.RowHandle;
             var type = hit.InRow ? GridMenuType.Row : hit.InColumnPanel ? GridMenuType.Column : GridMenuType.User;
             var menu = new DevExpress.XtraGrid.Menu.GridViewMenu(gv) { MenuType = type };
-            var e = new PopupMenuShowingEventArgs(type, menu, hit, location);
+            var e = new PopupMenuShowingEventArgs(type, menu, hit, new Point(location.X + grid.Left, location.Y + grid.Top));
             gv.RaisePopupMenuShowing(e);
             if (e.Allow && e.Menu != null && e.Menu.Items.Count > 0) e.Menu.ShowPopup(grid, location);
         }
