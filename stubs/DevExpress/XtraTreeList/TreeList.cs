@@ -351,7 +351,7 @@ namespace DevExpress.XtraTreeList
         // ---- hit test ----
         public TreeListHitInfo CalcHitInfo(Point point)
         {
-            var h = view.HitTest(point);
+            var h = view.HitTest(new Point(point.X - view.Left, point.Y - view.Top));
             var node = (h.Node?.Tag) as TreeListNode;
             var type = node == null ? HitInfoType.None : h.Location == TreeViewHitTestLocations.PlusMinus ? HitInfoType.Button : h.Location == TreeViewHitTestLocations.StateImage ? HitInfoType.NodeCheckBox : HitInfoType.Cell;
             return new TreeListHitInfo(node, node == null ? null : Columns.Cast<TreeListColumn>().Where(c => c.Visible).OrderBy(c => c.VisibleIndex).FirstOrDefault(), type, h.Node?.Bounds ?? Rectangle.Empty);
@@ -441,6 +441,9 @@ namespace DevExpress.XtraTreeList
             if (n.Expanded) tn.Expand();
         }
 
+        /// <summary>Mouse arguments of the inner tree view, moved into the tree list's coordinates.</summary>
+        DXMouseEventArgs ToControl(MouseEventArgs e) => new DXMouseEventArgs(e.Button, e.Clicks, e.X + view.Left, e.Y + view.Top, e.Delta);
+
         void HookView()
         {
             view.AfterSelect += (s, e) => { if (syncing == 0) { syncing++; try { SetFocusedNode(e.Node?.Tag as TreeListNode); } finally { syncing--; } } };
@@ -458,19 +461,19 @@ namespace DevExpress.XtraTreeList
             view.NodeMouseClick += (s, e) => { if (e.Button == MouseButtons.Right) view.SelectedNode = e.Node; };
             view.MouseDown += (s, e) =>
             {
-                OnMouseDown(e);
+                OnMouseDown(ToControl(e));
                 if (e.Button != MouseButtons.Right || !OptionsMenu.EnableNodeMenu && !OptionsMenu.EnableColumnMenu) return;
-                var hit = CalcHitInfo(e.Location);
+                var hit = CalcHitInfo(ToControl(e).Location);
                 var menu = new DevExpress.XtraTreeList.Menu.TreeListMenu(this) { MenuType = hit.Node != null ? DevExpress.XtraTreeList.Menu.TreeListMenuType.Node : DevExpress.XtraTreeList.Menu.TreeListMenuType.User };
                 var args = new PopupMenuShowingEventArgs(menu, hit, e.Location);
                 PopupMenuShowing?.Invoke(this, args);
                 if (args.Allow && args.Menu != null && args.Menu.Items.Count > 0) args.Menu.ShowPopup(view, e.Location);
             };
-            view.MouseUp += (s, e) => OnMouseUp(e);
-            view.MouseMove += (s, e) => OnMouseMove(e);
-            view.Click += (s, e) => OnClick(e);
-            view.DoubleClick += (s, e) => OnDoubleClick(e);
-            view.MouseDoubleClick += (s, e) => OnMouseDoubleClick(e);
+            view.MouseUp += (s, e) => OnMouseUp(ToControl(e));
+            view.MouseMove += (s, e) => OnMouseMove(ToControl(e));
+            view.Click += (s, e) => OnClick(e is MouseEventArgs m ? ToControl(m) : e);
+            view.DoubleClick += (s, e) => OnDoubleClick(e is MouseEventArgs m ? ToControl(m) : e);
+            view.MouseDoubleClick += (s, e) => OnMouseDoubleClick(ToControl(e));
             view.KeyDown += (s, e) => OnKeyDown(e);
             view.KeyUp += (s, e) => OnKeyUp(e);
             view.KeyPress += (s, e) => OnKeyPress(e);
