@@ -24,10 +24,12 @@ namespace DevExpress.XtraGrid
         readonly DataGridView grid;
         readonly Label footer;
         readonly TextBox findBox;
+        readonly Panel filterRow = new Panel { Dock = DockStyle.Top, Height = 22, Visible = false };
         BaseView mainView;
         object dataSource;
         int updateLock, syncing;
         bool hasNewItemRow;
+        int hoverRow = -2, hoverCol = -2;
 
         public GridControl()
         {
@@ -42,6 +44,7 @@ namespace DevExpress.XtraGrid
             findBox = new TextBox { Dock = DockStyle.Top, Visible = false };
             Controls.Add(grid);
             Controls.Add(footer);
+            Controls.Add(filterRow);
             Controls.Add(findBox);
             ViewCollection = new ViewRepositoryCollection(this);
             LevelTree = new GridLevelTree(this);
@@ -77,16 +80,16 @@ namespace DevExpress.XtraGrid
 
         public object DataSource
         {
-            get => dataSource ?? (mainView as ColumnView)?.DataSource;
+            get => (mainView as ColumnView)?.DataSource ?? dataSource;
             set
             {
                 dataSource = value;
                 (mainView as ColumnView)?.SetDataSource(value);
-                foreach (var v in ViewCollection.OfType<ColumnView>()) if (v != mainView && v.SourceView == null && v.DataSource == null) { }
                 DataSourceChanged?.Invoke(this, EventArgs.Empty);
             }
         }
-        public string DataMember { get; set; } = "";
+        string dataMember = "";
+        public string DataMember { get => dataMember; set { dataMember = value ?? ""; if (dataSource != null) (mainView as ColumnView)?.SetDataSource(dataSource); } }
         public event EventHandler DataSourceChanged;
 
         public void BeginInit() { updateLock++; }
@@ -170,19 +173,63 @@ namespace DevExpress.XtraGrid
                         .Where(s => s.SummaryType != DevExpress.Data.SummaryItemType.None).Select(s => c.GetCaption() + ": " + s.GetDisplayText(s.SummaryValue))));
                 }
                 findBox.Visible = cv.OptionsFind.AlwaysVisible || (gv?.IsFindPanelVisible ?? false);
+                filterRow.Visible = gv != null && gv.OptionsView.ShowAutoFilterRow;
+                if (filterRow.Visible) LayoutFilterRow();
                 bool allowAdd = gv != null && gv.OptionsView.NewItemRowPosition != NewItemRowPosition.None && editable && cv.OptionsBehavior.AllowAddRows;
                 hasNewItemRow = allowAdd;
                 int count = cv.RowCount + (allowAdd ? 1 : 0);
                 if (grid.RowCount != count)
                 {
                     if (inplace != null && editRow >= count) CloseInplaceEditor(false);
-                    try { grid.RowCount = count; }
-                    catch (InvalidOperationException) { grid.CurrentCell = null; grid.RowCount = count; }
+                    // Dropping rows one by one is slow, so fewer rows start from an empty grid.
+                    try { if (count < grid.RowCount) grid.Rows.Clear(); grid.RowCount = count; }
+                    catch (InvalidOperationException) { grid.CurrentCell = null; grid.Rows.Clear(); grid.RowCount = count; }
                 }
                 grid.Invalidate();
             }
             finally { syncing--; }
             SyncFocus();
+        }
+
+        // ---- auto filter row: a text box over each shown column; typing filters that column ----
+        void LayoutFilterRow()
+        {
+            while (filterRow.Controls.Count > shownColumns.Count) filterRow.Controls.RemoveAt(filterRow.Controls.Count - 1);
+            for (int i = 0; i < shownColumns.Count; i++)
+            {
+                if (filterRow.Controls.Count <= i)
+                {
+                    var tb = new TextBox { BorderStyle = BorderStyle.FixedSingle };
+                    tb.TextChanged += (s, e) => ApplyAutoFilter((GridColumn)((TextBox)s).Tag, ((TextBox)s).Text);
+                    filterRow.Controls.Add(tb);
+                }
+                var box = (TextBox)filterRow.Controls[i];
+                var c = shownColumns[i];
+                box.Tag = c;
+                box.Enabled = c.OptionsFilter.AllowAutoFilter && c.OptionsFilter.AllowFilter;
+                var r = grid.GetColumnDisplayRectangle(i, false);
+                box.Visible = r.Width > 0;
+                box.SetBounds(r.X, 0, r.Width, filterRow.Height);
+            }
+        }
+
+        void ApplyAutoFilter(GridColumn c, string text)
+        {
+            if (c == null || syncing > 0) return;
+            if (string.IsNullOrWhiteSpace(text)) { c.FilterInfo = new ColumnFilterInfo(); return; }
+            var prop = new DevExpress.Data.Filtering.OperandProperty(c.FieldName);
+            var value = new DevExpress.Data.Filtering.OperandValue(text.Trim());
+            DevExpress.Data.Filtering.CriteriaOperator criteria;
+            switch (c.OptionsFilter.AutoFilterCondition)
+            {
+                case AutoFilterCondition.Equals: criteria = new DevExpress.Data.Filtering.BinaryOperator(prop, value, DevExpress.Data.Filtering.BinaryOperatorType.Equal); break;
+                case AutoFilterCondition.Like: case AutoFilterCondition.BeginsWith: criteria = new DevExpress.Data.Filtering.FunctionOperator(DevExpress.Data.Filtering.FunctionOperatorType.StartsWith, prop, value); break;
+                case AutoFilterCondition.EndsWith: criteria = new DevExpress.Data.Filtering.FunctionOperator(DevExpress.Data.Filtering.FunctionOperatorType.EndsWith, prop, value); break;
+                case AutoFilterCondition.Greater: criteria = new DevExpress.Data.Filtering.BinaryOperator(prop, value, DevExpress.Data.Filtering.BinaryOperatorType.Greater); break;
+                case AutoFilterCondition.Less: criteria = new DevExpress.Data.Filtering.BinaryOperator(prop, value, DevExpress.Data.Filtering.BinaryOperatorType.Less); break;
+                default: criteria = new DevExpress.Data.Filtering.FunctionOperator(DevExpress.Data.Filtering.FunctionOperatorType.Contains, prop, value); break;
+            }
+            c.FilterInfo = new ColumnFilterInfo(criteria);
         }
 
         internal void SyncFocus()
@@ -262,20 +309,33 @@ namespace DevExpress.XtraGrid
             return result;
         }
 
-        internal GridHitInfo CalcHitInfo(Point p)
+        /// <summary>What lies under a point given in the grid control's coordinates.</summary>
+        internal GridHitInfo CalcHitInfo(Point p) => HitGrid(new Point(p.X - grid.Left, p.Y - grid.Top));
+
+        GridHitInfo HitGrid(Point p)
         {
             var h = grid.HitTest(p.X, p.Y);
+            int row = hasNewItemRow && h.RowIndex == View?.RowCount ? NewItemRowHandle : h.RowIndex;
             GridColumn col = h.ColumnIndex >= 0 && h.ColumnIndex < shownColumns.Count ? shownColumns[h.ColumnIndex] : null;
             switch (h.Type)
             {
-                case DataGridViewHitTestType.Cell: return new GridHitInfo(GridHitTest.RowCell, h.RowIndex, col, p);
-                case DataGridViewHitTestType.RowHeader: return new GridHitInfo(GridHitTest.RowIndicator, h.RowIndex, null, p);
+                case DataGridViewHitTestType.Cell: return new GridHitInfo(GridHitTest.RowCell, row, col, p);
+                case DataGridViewHitTestType.RowHeader: return new GridHitInfo(GridHitTest.RowIndicator, row, null, p);
                 case DataGridViewHitTestType.ColumnHeader: return new GridHitInfo(GridHitTest.Column, InvalidRowHandle, col, p);
                 case DataGridViewHitTestType.TopLeftHeader: return new GridHitInfo(GridHitTest.ColumnPanel, InvalidRowHandle, null, p);
                 case DataGridViewHitTestType.HorizontalScrollBar: return new GridHitInfo(GridHitTest.HScrollBar, InvalidRowHandle, null, p);
                 case DataGridViewHitTestType.VerticalScrollBar: return new GridHitInfo(GridHitTest.VScrollBar, InvalidRowHandle, null, p);
             }
             return new GridHitInfo(GridHitTest.EmptyRow, InvalidRowHandle, null, p);
+        }
+
+        /// <summary>Mouse arguments of the inner grid, moved into the grid control's coordinates (the views' events carry these).</summary>
+        DXMouseEventArgs ToControl(MouseEventArgs e) => new DXMouseEventArgs(e.Button, e.Clicks, e.X + grid.Left, e.Y + grid.Top, e.Delta);
+        DXMouseEventArgs ToControl(EventArgs e, int clicks)
+        {
+            if (e is MouseEventArgs m) return ToControl(m);
+            var p = PointToClient(MousePosition);
+            return new DXMouseEventArgs(MouseButtons.Left, clicks, p.X, p.Y, 0);
         }
 
         GridColumn ColumnAt(int index) => index >= 0 && index < shownColumns.Count ? shownColumns[index] : null;
@@ -409,19 +469,24 @@ namespace DevExpress.XtraGrid
             grid.CellMouseClick += (s, e) =>
             {
                 if (!(mainView is GridView gv) || e.RowIndex < 0) return;
-                var me = new MouseEventArgs(e.Button, e.Clicks, e.X, e.Y, e.Delta);
-                var hit = CalcHitInfo(grid.PointToClient(Cursor.Position));
+                var gp = grid.PointToClient(Cursor.Position);
+                var me = ToControl(new MouseEventArgs(e.Button, e.Clicks, gp.X, gp.Y, e.Delta));
+                var hit = HitGrid(gp);
                 var c = ColumnAt(e.ColumnIndex);
                 if (c != null) gv.RaiseRowCellClick(new RowCellClickEventArgs(me, e.RowIndex, c, gv.GetRowCellValue(e.RowIndex, c), hit));
                 gv.RaiseRowClick(new RowClickEventArgs(me, e.RowIndex, hit));
             };
             grid.MouseDown += (s, e) =>
             {
-                mainView?.RaiseMouseDown(e);
-                OnMouseDown(e);
-                if (e.Button == MouseButtons.Right) ShowViewMenu(e.Location);
+                var de = ToControl(e);
+                mainView?.RaiseMouseDown(de);
+                OnMouseDown(de);
+                if (!de.Handled && e.Button == MouseButtons.Right) ShowViewMenu(e.Location);
             };
-            grid.MouseWheel += (s, e) => { mainView?.RaiseMouseWheel(e); OnMouseWheel(e); };
+            grid.ColumnWidthChanged += (s, e) => { if (filterRow.Visible) LayoutFilterRow(); };
+            grid.Scroll += (s, e) => { if (filterRow.Visible && e.ScrollOrientation == ScrollOrientation.HorizontalScroll) LayoutFilterRow(); };
+            grid.Resize += (s, e) => { if (filterRow.Visible) LayoutFilterRow(); };
+            grid.MouseWheel += (s, e) => { var de = ToControl(e); mainView?.RaiseMouseWheel(de); OnMouseWheel(de); };
             grid.Scroll += (s, e) => { if (e.ScrollOrientation == ScrollOrientation.VerticalScroll) (mainView as GridView)?.RaiseTopRowChanged(grid.FirstDisplayedScrollingRowIndex); };
             grid.CellErrorTextNeeded += (s, e) => { if (mainView is GridView gv && e.RowIndex >= 0) e.ErrorText = gv.GetCellError(e.RowIndex, ColumnAt(e.ColumnIndex)); };
             grid.Paint += (s, e) =>
@@ -429,10 +494,22 @@ namespace DevExpress.XtraGrid
                 if (!(mainView is GridView gv) || !gv.HasEmptyForeground || gv.RowCount > 0) return;
                 gv.RaiseCustomDrawEmptyForeground(new DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs(e.Graphics, GetRowsArea(), new AppearanceObject()));
             };
-            grid.MouseUp += (s, e) => { mainView?.RaiseMouseUp(e); OnMouseUp(e); };
-            grid.MouseMove += (s, e) => { mainView?.RaiseMouseMove(e); OnMouseMove(e); };
-            grid.Click += (s, e) => { mainView?.RaiseClick(); OnClick(e); };
-            grid.DoubleClick += (s, e) => { mainView?.RaiseDoubleClick(); OnDoubleClick(e); };
+            grid.MouseUp += (s, e) => { var de = ToControl(e); mainView?.RaiseMouseUp(de); OnMouseUp(de); };
+            grid.MouseMove += (s, e) =>
+            {
+                var de = ToControl(e);
+                mainView?.RaiseMouseMove(de);
+                OnMouseMove(de);
+                // The tooltip controller is asked once per hovered cell, with the point in the grid control's coordinates.
+                var h = grid.HitTest(e.X, e.Y);
+                if (ToolTipController != null && (h.RowIndex != hoverRow || h.ColumnIndex != hoverCol))
+                {
+                    hoverRow = h.RowIndex; hoverCol = h.ColumnIndex;
+                    ToolTipController.RequestInfo(this, de.Location);
+                }
+            };
+            grid.Click += (s, e) => { var de = ToControl(e, 1); mainView?.RaiseClick(de); OnClick(de); };
+            grid.DoubleClick += (s, e) => { var de = ToControl(e, 2); mainView?.RaiseDoubleClick(de); OnDoubleClick(de); };
             grid.MouseDoubleClick += (s, e) => OnMouseDoubleClick(e);
             grid.KeyDown += OnGridKeyDown;
             grid.KeyUp += (s, e) => { mainView?.RaiseKeyUp(e); if (!e.Handled) OnKeyUp(e); };
@@ -508,6 +585,7 @@ namespace DevExpress.XtraGrid
             inplace = editor; editRow = row; editCol = c;
             grid.Controls.Add(editor);
             editor.KeyDown += OnInplaceKeyDown;
+            editor.EditValueChanged += (s, e) => { if (inplace == editor) cv.RaiseCellValueChanging(editRow, editCol, editor.EditValue); };
             editor.Leave += (s, e) => CloseInplaceEditor(true);
             editor.Focus();
             if (firstChar.HasValue && editor.Controls.Count > 0 && editor.Controls[0] is TextBoxBase tb) { tb.Text = firstChar.Value.ToString(); tb.SelectionStart = tb.Text.Length; }
@@ -556,8 +634,18 @@ namespace DevExpress.XtraGrid
         void OnInplaceKeyDown(object sender, KeyEventArgs e)
         {
             EditorKeyDown?.Invoke(this, e);
+            // Keys the editor does not use itself also reach the view's KeyDown, as in the grid.
+            if (!e.Handled && (e.KeyCode == Keys.Enter || e.KeyCode == Keys.Tab || e.KeyCode == Keys.Escape || e.KeyCode == Keys.Up || e.KeyCode == Keys.Down))
+                mainView?.RaiseKeyDown(e);
             if (e.Handled) return;
             if (e.KeyCode == Keys.Escape) { CloseInplaceEditor(false); e.Handled = true; }
+            else if ((e.KeyCode == Keys.Up || e.KeyCode == Keys.Down) && !(sender is DevExpress.XtraEditors.PopupBaseEdit))
+            {
+                int row = editRow + (e.KeyCode == Keys.Up ? -1 : 1), col = shownColumns.IndexOf(editCol);
+                if (!CloseInplaceEditor(true)) return;
+                e.Handled = true;
+                if (row >= 0 && row < grid.RowCount && col >= 0) grid.CurrentCell = grid.Rows[row].Cells[col];
+            }
             else if (e.KeyCode == Keys.Enter || e.KeyCode == Keys.Tab)
             {
                 int row = editRow, col = shownColumns.IndexOf(editCol);
@@ -575,11 +663,11 @@ namespace DevExpress.XtraGrid
         void ShowViewMenu(Point location)
         {
             if (!(mainView is GridView gv)) return;
-            var hit = CalcHitInfo(location);
+            var hit = HitGrid(location);
             if (hit.InRow && hit.RowHandle >= 0) gv.FocusedRowHandle = hit.RowHandle;
             var type = hit.InRow ? GridMenuType.Row : hit.InColumnPanel ? GridMenuType.Column : GridMenuType.User;
             var menu = new DevExpress.XtraGrid.Menu.GridViewMenu(gv) { MenuType = type };
-            var e = new PopupMenuShowingEventArgs(type, menu, hit, location);
+            var e = new PopupMenuShowingEventArgs(type, menu, hit, new Point(location.X + grid.Left, location.Y + grid.Top));
             gv.RaisePopupMenuShowing(e);
             if (e.Allow && e.Menu != null && e.Menu.Items.Count > 0) e.Menu.ShowPopup(grid, location);
         }

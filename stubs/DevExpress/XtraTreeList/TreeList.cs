@@ -274,7 +274,15 @@ namespace DevExpress.XtraTreeList
             var old = focused;
             focused = node;
             if (node != null) for (var p = node.ParentNode; p != null; p = p.ParentNode) p.SetExpanded(true);
-            if (syncing == 0) { RefreshShown(); }
+            if (syncing == 0)
+            {
+                if (node?.shown != null && node.shown.TreeView == view && !refreshPending)
+                {
+                    syncing++;
+                    try { node.shown.EnsureVisible(); view.SelectedNode = node.shown; } finally { syncing--; }
+                }
+                else RefreshShown();
+            }
             FocusedNodeChanged?.Invoke(this, new FocusedNodeChangedEventArgs(old, node));
         }
         public object GetFocusedRowCellValue(TreeListColumn column) => GetNodeValue(focused, column);
@@ -307,8 +315,9 @@ namespace DevExpress.XtraTreeList
         public void ShowEditor() { var e = new CancelEventArgs(); ShowingEditor?.Invoke(this, e); }
         public void CloseEditor() { }
         public void PostEditor() { }
-        public void HideFindPanel() { findBox.Visible = false; ApplyFindFilter(""); }
-        public void ShowFindPanel() { findBox.Visible = true; }
+        bool findShown;
+        public void HideFindPanel() { findShown = false; findBox.Visible = OptionsFind.AlwaysVisible; ApplyFindFilter(""); }
+        public void ShowFindPanel() { findShown = true; findBox.Visible = true; }
         public void ShowCustomization() { }
         public Form CustomizationForm => null;
 
@@ -342,7 +351,7 @@ namespace DevExpress.XtraTreeList
         // ---- hit test ----
         public TreeListHitInfo CalcHitInfo(Point point)
         {
-            var h = view.HitTest(point);
+            var h = view.HitTest(new Point(point.X - view.Left, point.Y - view.Top));
             var node = (h.Node?.Tag) as TreeListNode;
             var type = node == null ? HitInfoType.None : h.Location == TreeViewHitTestLocations.PlusMinus ? HitInfoType.Button : h.Location == TreeViewHitTestLocations.StateImage ? HitInfoType.NodeCheckBox : HitInfoType.Cell;
             return new TreeListHitInfo(node, node == null ? null : Columns.Cast<TreeListColumn>().Where(c => c.Visible).OrderBy(c => c.VisibleIndex).FirstOrDefault(), type, h.Node?.Bounds ?? Rectangle.Empty);
@@ -403,6 +412,7 @@ namespace DevExpress.XtraTreeList
                 view.BeginUpdate();
                 view.Nodes.Clear();
                 view.CheckBoxes = OptionsView.ShowCheckBoxes;
+                findBox.Visible = findShown || OptionsFind.AlwaysVisible;
                 foreach (var n in Nodes) AddShown(view.Nodes, n);
                 if (focused?.shown != null) view.SelectedNode = focused.shown;
                 view.EndUpdate();
@@ -431,6 +441,9 @@ namespace DevExpress.XtraTreeList
             if (n.Expanded) tn.Expand();
         }
 
+        /// <summary>Mouse arguments of the inner tree view, moved into the tree list's coordinates.</summary>
+        DXMouseEventArgs ToControl(MouseEventArgs e) => new DXMouseEventArgs(e.Button, e.Clicks, e.X + view.Left, e.Y + view.Top, e.Delta);
+
         void HookView()
         {
             view.AfterSelect += (s, e) => { if (syncing == 0) { syncing++; try { SetFocusedNode(e.Node?.Tag as TreeListNode); } finally { syncing--; } } };
@@ -448,19 +461,19 @@ namespace DevExpress.XtraTreeList
             view.NodeMouseClick += (s, e) => { if (e.Button == MouseButtons.Right) view.SelectedNode = e.Node; };
             view.MouseDown += (s, e) =>
             {
-                OnMouseDown(e);
+                OnMouseDown(ToControl(e));
                 if (e.Button != MouseButtons.Right || !OptionsMenu.EnableNodeMenu && !OptionsMenu.EnableColumnMenu) return;
-                var hit = CalcHitInfo(e.Location);
+                var hit = CalcHitInfo(ToControl(e).Location);
                 var menu = new DevExpress.XtraTreeList.Menu.TreeListMenu(this) { MenuType = hit.Node != null ? DevExpress.XtraTreeList.Menu.TreeListMenuType.Node : DevExpress.XtraTreeList.Menu.TreeListMenuType.User };
                 var args = new PopupMenuShowingEventArgs(menu, hit, e.Location);
                 PopupMenuShowing?.Invoke(this, args);
                 if (args.Allow && args.Menu != null && args.Menu.Items.Count > 0) args.Menu.ShowPopup(view, e.Location);
             };
-            view.MouseUp += (s, e) => OnMouseUp(e);
-            view.MouseMove += (s, e) => OnMouseMove(e);
-            view.Click += (s, e) => OnClick(e);
-            view.DoubleClick += (s, e) => OnDoubleClick(e);
-            view.MouseDoubleClick += (s, e) => OnMouseDoubleClick(e);
+            view.MouseUp += (s, e) => OnMouseUp(ToControl(e));
+            view.MouseMove += (s, e) => OnMouseMove(ToControl(e));
+            view.Click += (s, e) => OnClick(e is MouseEventArgs m ? ToControl(m) : e);
+            view.DoubleClick += (s, e) => OnDoubleClick(e is MouseEventArgs m ? ToControl(m) : e);
+            view.MouseDoubleClick += (s, e) => OnMouseDoubleClick(ToControl(e));
             view.KeyDown += (s, e) => OnKeyDown(e);
             view.KeyUp += (s, e) => OnKeyUp(e);
             view.KeyPress += (s, e) => OnKeyPress(e);
