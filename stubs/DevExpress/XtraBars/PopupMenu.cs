@@ -1,0 +1,90 @@
+// Stands in for DevExpress.XtraBars.PopupMenu: its links show as a real ContextMenuStrip; clicking an entry
+// raises the item's ItemClick.
+using System;
+using System.ComponentModel;
+using System.Drawing;
+using System.Linq;
+using System.Windows.Forms;
+
+namespace DevExpress.XtraBars
+{
+    public class PopupControl : Component
+    {
+        public string Name { get; set; }
+    }
+
+    public class PopupMenuBase : PopupControl
+    {
+        private ContextMenuStrip shown;
+
+        public PopupMenuBase() { ItemLinks = new BarItemLinkCollection(this); }
+        public PopupMenuBase(IContainer container) : this() { container?.Add(this); }
+        public PopupMenuBase(BarManager manager) : this() { Manager = manager; }
+
+        public BarManager Manager { get; set; }
+        public BarItemLinkCollection ItemLinks { get; }
+        public LinksInfo LinksPersistInfo => new LinksInfo(ItemLinks);
+        public bool Visible => shown != null && !shown.IsDisposed && shown.Visible;
+        public object Ribbon { get; set; }
+
+        public event CancelEventHandler BeforePopup;
+        public event EventHandler Popup;
+        public event EventHandler CloseUp;
+
+        public BarItemLink AddItem(BarItem item) => ItemLinks.Add(item);
+        public void AddItems(BarItem[] items) { foreach (var i in items) ItemLinks.Add(i); }
+        public void ClearLinks() => ItemLinks.Clear();
+
+        public void ShowPopup() => ShowPopup(Control.MousePosition);
+        public void ShowPopup(BarManager manager, Point screenPoint) { if (manager != null) Manager = manager; ShowPopup(screenPoint); }
+        public void ShowPopup(Point screenPoint)
+        {
+            var cancel = new CancelEventArgs();
+            BeforePopup?.Invoke(this, cancel);
+            if (cancel.Cancel) return;
+            HidePopup();
+            var menu = new ContextMenuStrip();
+            if (Manager?.Form != null) menu.RightToLeft = Manager.Form.RightToLeft;
+            FillMenu(menu.Items);
+            menu.Closed += (s, e) =>
+            {
+                CloseUp?.Invoke(this, EventArgs.Empty);
+                menu.BeginInvoke(new Action(menu.Dispose));
+            };
+            shown = menu;
+            menu.Show(screenPoint);
+            Popup?.Invoke(this, EventArgs.Empty);
+        }
+
+        public void HidePopup()
+        {
+            if (shown != null && !shown.IsDisposed) shown.Close();
+            shown = null;
+        }
+
+        internal void FillMenu(ToolStripItemCollection target) => Fill(target, ItemLinks);
+
+        internal static void Fill(ToolStripItemCollection target, BarItemLinkCollection links)
+        {
+            foreach (var link in links)
+            {
+                if (link.Item == null) continue;
+                if (link.BeginGroup && target.Count > 0) target.Add(new ToolStripSeparator());
+                target.Add(link.Item.CreateMenuItem(link));
+            }
+        }
+
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing) HidePopup();
+            base.Dispose(disposing);
+        }
+    }
+
+    public class PopupMenu : PopupMenuBase
+    {
+        public PopupMenu() { }
+        public PopupMenu(IContainer container) : base(container) { }
+        public PopupMenu(BarManager manager) : base(manager) { }
+    }
+}

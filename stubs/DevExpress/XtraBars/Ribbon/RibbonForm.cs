@@ -1,0 +1,29 @@
+// Stands in for DevExpress.XtraBars.Ribbon.RibbonForm: a plain Form that knows its ribbon and status bar.
+using System.Linq;
+using System.Windows.Forms;
+using DevExpress.Utils;
+
+namespace DevExpress.XtraBars.Ribbon
+{
+    public class RibbonForm : Form
+    {
+        private RibbonControl ribbon;
+        private RibbonStatusBar statusBar;
+
+        /// <summary>The ribbon set here, or else the first one among the form's controls.</summary>
+        public RibbonControl Ribbon
+        {
+            get => ribbon ?? Controls.OfType<RibbonControl>().FirstOrDefault();
+            set => ribbon = value;
+        }
+
+        public RibbonStatusBar StatusBar
+        {
+            get => statusBar ?? Controls.OfType<RibbonStatusBar>().FirstOrDefault();
+            set => statusBar = value;
+        }
+
+        public DefaultBoolean AllowFormGlass { get; set; } = DefaultBoolean.Default;
+        public RibbonVisibility RibbonVisibility { get; set; }
+    }
+}
