@@ -15,7 +15,7 @@ namespace DevExpress.XtraBars
 
     public class PopupMenuBase : PopupControl
     {
-        private ContextMenuStrip shown;
+        private Controls.PopupMenuBarControl shown;
 
         public PopupMenuBase() { ItemLinks = new BarItemLinkCollection(this); }
         public PopupMenuBase(IContainer container) : this() { container?.Add(this); }
@@ -25,6 +25,7 @@ namespace DevExpress.XtraBars
         public BarItemLinkCollection ItemLinks { get; }
         public LinksInfo LinksPersistInfo => new LinksInfo(ItemLinks);
         public bool Visible => shown != null && !shown.IsDisposed && shown.Visible;
+        public bool Opened => Visible;
         public object Ribbon { get; set; }
 
         public event CancelEventHandler BeforePopup;
@@ -43,7 +44,7 @@ namespace DevExpress.XtraBars
             BeforePopup?.Invoke(this, cancel);
             if (cancel.Cancel) return;
             HidePopup();
-            var menu = new ContextMenuStrip();
+            var menu = new Controls.PopupMenuBarControl(this);
             if (Manager?.Form != null) menu.RightToLeft = Manager.Form.RightToLeft;
             FillMenu(menu.Items);
             menu.Closed += (s, e) =>
@@ -86,5 +87,15 @@ namespace DevExpress.XtraBars
         public PopupMenu() { }
         public PopupMenu(IContainer container) : base(container) { }
         public PopupMenu(BarManager manager) : base(manager) { }
+    }
+}
+
+namespace DevExpress.XtraBars.Controls
+{
+    /// <summary>The window that shows an open popup menu.</summary>
+    public class PopupMenuBarControl : ContextMenuStrip
+    {
+        internal PopupMenuBarControl(PopupMenuBase menu) { Menu = menu; }
+        public PopupMenuBase Menu { get; }
     }
 }

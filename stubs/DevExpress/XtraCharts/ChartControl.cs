@@ -21,7 +21,9 @@ namespace DevExpress.XtraCharts
 
     public class ChartControl : Control, ISupportInitialize
     {
-        private Diagram diagram = new XYDiagram();
+        private Diagram diagram;
+        private readonly XYDiagram xyDiagram = new XYDiagram();
+        private readonly SimpleDiagram simpleDiagram = new SimpleDiagram();
         private object dataSource;
 
         public ChartControl()
@@ -36,7 +38,17 @@ namespace DevExpress.XtraCharts
             get => Series.ToArray();
             set { Series.Clear(); if (value != null) Series.AddRange(value); }
         }
-        public Diagram Diagram { get => diagram; set { diagram = value; Invalidate(); } }
+        /// <summary>The diagram set, or else the one the first series' view needs (none with axes for pie, doughnut, funnel).</summary>
+        public Diagram Diagram
+        {
+            get
+            {
+                if (diagram != null) return diagram;
+                var view = Series.Count > 0 ? Series[0].View : null;
+                return view is PieSeriesView || view is FunnelSeriesView ? (Diagram)simpleDiagram : xyDiagram;
+            }
+            set { diagram = value; Invalidate(); }
+        }
         public Legend Legend { get; } = new Legend();
         public ChartBorderOptions BorderOptions { get; } = new ChartBorderOptions();
         public EmptyChartText EmptyChartText { get; } = new EmptyChartText();
@@ -236,7 +248,15 @@ namespace DevExpress.XtraCharts
 
     public class BarSeriesView : SeriesViewBase { }
     public class SideBySideBarSeriesView : BarSeriesView { }
-    public class LineSeriesView : SeriesViewBase { }
+    public class LineSeriesView : SeriesViewBase
+    {
+        public LineStyle LineStyle { get; } = new LineStyle();
+    }
+
+    public class LineStyle
+    {
+        public int Thickness { get; set; } = 1;
+    }
     public class SplineAreaSeriesView : SeriesViewBase
     {
         public byte Transparency { get; set; }
@@ -245,11 +265,22 @@ namespace DevExpress.XtraCharts
     public class DoughnutSeriesView : PieSeriesView { }
     public class FunnelSeriesView : SeriesViewBase { }
 
+    public enum AxisAlignment { Near, Far, Zero }
+
     public abstract class Diagram { }
+
+    public class SimpleDiagram : Diagram { }
+
+    public class XYDiagramPane
+    {
+        public Color BackColor { get; set; }
+        public Color BorderColor { get; set; }
+    }
 
     public class XYDiagram : Diagram, ISupportInitialize
     {
         public bool Rotated { get; set; }
+        public XYDiagramPane DefaultPane { get; } = new XYDiagramPane();
         public AxisX AxisX { get; } = new AxisX();
         public AxisY AxisY { get; } = new AxisY();
         public void BeginInit() { }
@@ -265,6 +296,9 @@ namespace DevExpress.XtraCharts
         public DefaultBoolean Visibility { get; set; } = DefaultBoolean.Default;
         public QualitativeScaleOptions QualitativeScaleOptions { get; } = new QualitativeScaleOptions();
         public string VisibleInPanesSerializable { get; set; }
+        public Color Color { get; set; }
+        public bool Reverse { get; set; }
+        public AxisAlignment Alignment { get; set; }
     }
     public class AxisX : Axis { }
     public class AxisY : Axis { }
@@ -285,6 +319,8 @@ namespace DevExpress.XtraCharts
         public bool Visible { get; set; } = true;
         public string TextPattern { get; set; }
         public int Angle { get; set; }
+        public Font Font { get; set; }
+        public Color TextColor { get; set; }
         public ResolveOverlappingOptions ResolveOverlappingOptions { get; } = new ResolveOverlappingOptions();
     }
 

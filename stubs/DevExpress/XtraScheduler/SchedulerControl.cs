@@ -231,6 +231,7 @@ namespace DevExpress.XtraScheduler
         internal SchedulerViewBase(SchedulerControl control) { Control = control; ViewInfo = new SchedulerViewInfoBase(control); }
         internal SchedulerControl Control { get; }
         public bool Enabled { get; set; } = true;
+        public bool UseOptimizedScrolling { get; set; } = true;
         public SchedulerViewInfoBase ViewInfo { get; }
         public NavigationButtonVisibility NavigationButtonVisibility { get; set; }
         public AppointmentDisplayOptions AppointmentDisplayOptions { get; } = new AppointmentDisplayOptions();

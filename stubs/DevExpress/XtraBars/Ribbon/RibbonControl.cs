@@ -309,6 +309,15 @@ namespace DevExpress.XtraBars.Ribbon
 
         public RibbonControl Ribbon { get; set; }
         public BarItemLinkCollection ItemLinks { get; }
+        public ViewInfo.RibbonStatusBarViewInfo ViewInfo => new ViewInfo.RibbonStatusBarViewInfo(this);
+
+        /// <summary>Lays the items out again now.</summary>
+        public void LayoutChanged()
+        {
+            if (rebuildPending) Rebuild();
+            strip.PerformLayout();
+            Invalidate(true);
+        }
 
         private void ScheduleRebuild()
         {
