@@ -90,10 +90,10 @@ namespace DevExpress.XtraBars
 
         protected void OnChanged() { Changed?.Invoke(this, EventArgs.Empty); }
 
+        /// <summary>Raises ItemClick as a click would; a disabled item's control can't be clicked, but this still runs.</summary>
         public void PerformClick() { PerformClick(null); }
         internal virtual void PerformClick(BarItemLink link)
         {
-            if (!Enabled) return;
             var args = new ItemClickEventArgs(this, link);
             ItemClick?.Invoke(this, args);
             Manager?.RaiseItemClick(args);
@@ -205,7 +205,6 @@ namespace DevExpress.XtraBars
 
         internal override void PerformClick(BarItemLink link)
         {
-            if (!Enabled) return;
             if (GroupIndex == 0) Checked = !Checked;
             else if (!Checked)
             {
