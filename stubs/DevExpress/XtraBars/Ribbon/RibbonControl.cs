@@ -110,6 +110,18 @@ namespace DevExpress.XtraBars.Ribbon
         public void BeginInit() { }
         public void EndInit() { ScheduleRebuild(); }
 
+        private int shownHeight;
+        private bool displayHidden;
+        /// <summary>The form hides or shows the ribbon's pages; the control itself stays where it is.</summary>
+        internal void SetDisplayHidden(bool hidden)
+        {
+            if (hidden == displayHidden) return;
+            displayHidden = hidden;
+            tabs.Visible = !hidden;
+            if (hidden) { shownHeight = Height; Height = 0; }
+            else if (shownHeight > 0) Height = shownHeight;
+        }
+
         /// <summary>Called when pages, groups or links change: the tabs are rebuilt once the changes settle.</summary>
         internal void ScheduleRebuild()
         {

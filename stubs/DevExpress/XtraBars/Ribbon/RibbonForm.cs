@@ -9,12 +9,13 @@ namespace DevExpress.XtraBars.Ribbon
     {
         private RibbonControl ribbon;
         private RibbonStatusBar statusBar;
+        private RibbonVisibility ribbonVisibility;
 
         /// <summary>The ribbon set here, or else the first one among the form's controls.</summary>
         public RibbonControl Ribbon
         {
             get => ribbon ?? Controls.OfType<RibbonControl>().FirstOrDefault();
-            set => ribbon = value;
+            set { ribbon = value; ApplyRibbonVisibility(); }
         }
 
         public RibbonStatusBar StatusBar
@@ -24,6 +25,14 @@ namespace DevExpress.XtraBars.Ribbon
         }
 
         public DefaultBoolean AllowFormGlass { get; set; } = DefaultBoolean.Default;
-        public RibbonVisibility RibbonVisibility { get; set; }
+
+        /// <summary>Hidden hides the ribbon's display (its pages) while the ribbon control stays on the form.</summary>
+        public RibbonVisibility RibbonVisibility
+        {
+            get => ribbonVisibility;
+            set { ribbonVisibility = value; ApplyRibbonVisibility(); }
+        }
+
+        private void ApplyRibbonVisibility() { Ribbon?.SetDisplayHidden(ribbonVisibility == RibbonVisibility.Hidden); }
     }
 }
