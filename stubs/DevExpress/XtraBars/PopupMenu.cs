@@ -8,9 +8,11 @@ using System.Windows.Forms;
 
 namespace DevExpress.XtraBars
 {
-    public class PopupControl : Component
+    public class PopupControl : Component, ISupportInitialize
     {
         public string Name { get; set; }
+        public void BeginInit() { }
+        public void EndInit() { }
     }
 
     public class PopupMenuBase : PopupControl
@@ -45,7 +47,9 @@ namespace DevExpress.XtraBars
             if (cancel.Cancel) return;
             HidePopup();
             var menu = new Controls.PopupMenuBarControl(this);
-            if (Manager?.Form != null) menu.RightToLeft = Manager.Form.RightToLeft;
+            if (Manager?.RightToLeft == Utils.DefaultBoolean.True) menu.RightToLeft = RightToLeft.Yes;
+            else if (Manager?.RightToLeft == Utils.DefaultBoolean.False) menu.RightToLeft = RightToLeft.No;
+            else if (Manager?.Form != null) menu.RightToLeft = Manager.Form.RightToLeft;
             FillMenu(menu.Items);
             menu.Closed += (s, e) =>
             {

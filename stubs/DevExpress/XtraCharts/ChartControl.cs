@@ -157,8 +157,10 @@ namespace DevExpress.XtraCharts
         protected override void SetItem(int index, Series s) { RemoveItem(index); InsertItem(index, s); }
     }
 
-    public class SeriesBase
+    public class SeriesBase : ISupportInitialize
     {
+        public void BeginInit() { }
+        public void EndInit() { }
         private SeriesViewBase view;
         internal ChartControl Owner;
         public SeriesViewBase View { get => view; set { view = value; Owner?.Changed(); } }
@@ -228,8 +230,10 @@ namespace DevExpress.XtraCharts
         public object Tag { get; set; }
     }
 
-    public abstract class SeriesViewBase
+    public abstract class SeriesViewBase : ISupportInitialize
     {
+        public void BeginInit() { }
+        public void EndInit() { }
         public Color Color { get; set; } = Color.Empty;
 
         internal static SeriesViewBase Create(ViewType type)
