@@ -30,7 +30,7 @@ namespace DevExpress.XtraBars
         public Collection<BarDockControl> DockControls { get; } = new Collection<BarDockControl>();
         public int MaxItemId { get; set; }
         public DefaultBoolean RightToLeft { get; set; } = DefaultBoolean.Default;
-        public bool IsUpdateLocked => updateLevel > 0;
+        internal bool IsUpdateLocked => updateLevel > 0;
 
         /// <summary>The form whose edges hold the bars.</summary>
         public Control Form
@@ -97,7 +97,6 @@ namespace DevExpress.XtraBars
         private bool visible = true;
         public BarItemLinkCollection ItemLinks { get; }
         public LinksInfo LinksPersistInfo => new LinksInfo(ItemLinks);
-        public BarOptions OptionsBar { get; } = new BarOptions();
         public BarItemLink AddItem(BarItem item) => ItemLinks.Add(item);
         public void AddItems(BarItem[] items) { foreach (var i in items) ItemLinks.Add(i); }
 
@@ -130,15 +129,6 @@ namespace DevExpress.XtraBars
             }
             strip.ResumeLayout();
         }
-    }
-
-    public class BarOptions
-    {
-        public bool AllowQuickCustomization { get; set; } = true;
-        public bool DrawDragBorder { get; set; } = true;
-        public bool UseWholeRow { get; set; }
-        public bool MultiLine { get; set; }
-        public bool DrawBorder { get; set; } = true;
     }
 
     /// <summary>One edge of the form where bars dock; here an empty panel (the bars dock on the form itself).</summary>

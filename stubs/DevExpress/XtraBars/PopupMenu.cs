@@ -32,7 +32,6 @@ namespace DevExpress.XtraBars
 
         public event CancelEventHandler BeforePopup;
         public event EventHandler Popup;
-        public event EventHandler CloseUp;
 
         public BarItemLink AddItem(BarItem item) => ItemLinks.Add(item);
         public void AddItems(BarItem[] items) { foreach (var i in items) ItemLinks.Add(i); }
@@ -53,7 +52,6 @@ namespace DevExpress.XtraBars
             FillMenu(menu.Items);
             menu.Closed += (s, e) =>
             {
-                CloseUp?.Invoke(this, EventArgs.Empty);
                 menu.BeginInvoke(new Action(menu.Dispose));
             };
             shown = menu;
@@ -61,7 +59,7 @@ namespace DevExpress.XtraBars
             Popup?.Invoke(this, EventArgs.Empty);
         }
 
-        public void HidePopup()
+        internal void HidePopup()
         {
             if (shown != null && !shown.IsDisposed) shown.Close();
             shown = null;

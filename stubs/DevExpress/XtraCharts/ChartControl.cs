@@ -65,7 +65,7 @@ namespace DevExpress.XtraCharts
         public ChartHitInfo CalcHitInfo(Point pt) => CalcHitInfo(pt, false);
         public ChartHitInfo CalcHitInfo(Point pt, bool useCache)
         {
-            foreach (var hit in Layout())
+            foreach (var hit in BarLayout())
                 if (hit.Item1.Contains(pt)) return new ChartHitInfo(hit.Item2, hit.Item3);
             return new ChartHitInfo(null, null);
         }
@@ -76,7 +76,7 @@ namespace DevExpress.XtraCharts
         internal void Changed() { Invalidate(); }
 
         // The plain renderer: one bar per point of each visible series, side by side.
-        private List<Tuple<Rectangle, Series, SeriesPoint>> Layout()
+        private List<Tuple<Rectangle, Series, SeriesPoint>> BarLayout()
         {
             var list = new List<Tuple<Rectangle, Series, SeriesPoint>>();
             var shown = Series.Where(s => s.Visible && s.Points.Count > 0).ToList();
@@ -100,7 +100,7 @@ namespace DevExpress.XtraCharts
         protected override void OnPaint(PaintEventArgs e)
         {
             base.OnPaint(e);
-            var bars = Layout();
+            var bars = BarLayout();
             if (bars.Count == 0)
             {
                 TextRenderer.DrawText(e.Graphics, EmptyChartText.Text ?? "", Font, ClientRectangle, ForeColor, TextFormatFlags.HorizontalCenter | TextFormatFlags.VerticalCenter);
@@ -119,7 +119,6 @@ namespace DevExpress.XtraCharts
         internal ChartHitInfo(Series series, SeriesPoint point) { Series = series; SeriesPoint = point; }
         public Series Series { get; }
         public SeriesPoint SeriesPoint { get; }
-        public bool InSeries => Series != null;
     }
 
     public class ChartBorderOptions

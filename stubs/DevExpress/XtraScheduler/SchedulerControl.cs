@@ -90,10 +90,9 @@ namespace DevExpress.XtraScheduler
 
     public class AppointmentLabel
     {
-        public AppointmentLabel(object id, string displayName, string menuCaption, Color color) { Id = id; DisplayName = displayName; MenuCaption = menuCaption; Color = color; }
+        public AppointmentLabel(object id, string displayName, string menuCaption, Color color) { Id = id; DisplayName = displayName; Color = color; }
         public object Id { get; }
         public string DisplayName { get; set; }
-        public string MenuCaption { get; set; }
         public Color Color { get; set; }
     }
 
@@ -150,7 +149,6 @@ namespace DevExpress.XtraScheduler
         public Resource CreateResource(object id, string caption, Color color) => new Resource(id, caption) { Color = color };
         public void Add(Resource resource) => Items.Add(resource);
         public void Clear() => Items.Clear();
-        public Resource GetResourceById(object id) => Items.FirstOrDefault(r => Equals(r.Id, id));
     }
 
     public class AppointmentDependencyStorage

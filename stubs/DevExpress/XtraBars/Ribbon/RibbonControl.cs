@@ -288,7 +288,6 @@ namespace DevExpress.XtraBars.Ribbon
         public object Tag { get; set; }
         public BarItemLinkCollection ItemLinks { get; }
         public bool ShowCaptionButton { get; set; } = true;
-        public bool AllowTextClipping { get; set; } = true;
         public RibbonPageImageOptions ImageOptions { get; } = new RibbonPageImageOptions();
     }
 

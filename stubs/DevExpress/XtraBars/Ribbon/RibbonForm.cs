@@ -1,7 +1,6 @@
 // Stands in for DevExpress.XtraBars.Ribbon.RibbonForm: a plain Form that knows its ribbon and status bar.
 using System.Linq;
 using System.Windows.Forms;
-using DevExpress.Utils;
 
 namespace DevExpress.XtraBars.Ribbon
 {
@@ -24,7 +23,6 @@ namespace DevExpress.XtraBars.Ribbon
             set => statusBar = value;
         }
 
-        public DefaultBoolean AllowFormGlass { get; set; } = DefaultBoolean.Default;
 
         /// <summary>Hidden hides the ribbon's display (its pages) while the ribbon control stays on the form.</summary>
         public RibbonVisibility RibbonVisibility
