@@ -277,7 +277,7 @@ Partial Public Class FrmFatora
             String.Equals(context.ConnectionString, OBJ.SQLconn.ConnectionString, StringComparison.Ordinal)
     End Function
     Private Function AddJournalFieldRow(ByVal writer As VelratoDataAccess, ByVal fields As IEnumerable(Of KeyValuePair(Of String, Object)),
-                                        Optional ByVal role As VelratoDataAccess.InvoiceJournalLegRole = VelratoDataAccess.InvoiceJournalLegRole.Normal,
+                                        Optional ByVal role As SilaDataAccess.InvoiceJournalLegRole = SilaDataAccess.InvoiceJournalLegRole.Normal,
                                         Optional ByVal neutralPairKey As Long = 0, Optional ByVal costStoreID As Long = 0) As String
         Return writer.StageInvoiceJournalFieldsWithStore(fields, role, neutralPairKey, costStoreID)
     End Function

@@ -59,13 +59,13 @@ Partial Public Class FrmFatora
         Dim invoice = CLng(OBJ.ToDec(FatoraID.Text, Nothing))
         Return ReadStoreOrderStatusFor(invoice, DocumentType_Sheet, SilaStoreDesktop.Repository)
     End Function
-    Private Function ReadStoreOrderStatusFor(invoice As Long, sheet As Object, repo As SilaStoreRepository) As String
+    Private Function ReadStoreOrderStatusFor(invoice As Long, sheet As Object, repo As VelratoStoreRepository) As String
 
         Using conn = repo.Open()
-            If Not SilaStoreRepository.Ready(conn) Then Return Nothing
+            If Not VelratoStoreRepository.Ready(conn) Then Return Nothing
             ' A status is found whether the invoice is linked as the preliminary or as the sales
             ' document. No row, or a non-string value, gives Nothing.
-            Return TryCast(SilaStoreRepository.Scalar(conn, Nothing,
+            Return TryCast(VelratoStoreRepository.Scalar(conn, Nothing,
                 "SELECT Status FROM sila_store.Inbox WHERE (PreliminaryID=@f AND PreliminarySheetID=@s) OR (SalesID=@f AND SalesSheetID=@s)",
                 "@f", invoice, "@s", sheet), String)
         End Using
@@ -118,8 +118,8 @@ Partial Public Class FrmFatora
     Private Function StoreRequest() As Guid?
         If Not SilaStoreAvailability.IsAvailable Then Return Nothing
         Using conn = SilaStoreDesktop.Repository.Open()
-            If Not SilaStoreRepository.Ready(conn) Then Return Nothing
-            Dim value = SilaStoreRepository.Scalar(conn, Nothing,
+            If Not VelratoStoreRepository.Ready(conn) Then Return Nothing
+            Dim value = VelratoStoreRepository.Scalar(conn, Nothing,
              "SELECT RequestID FROM sila_store.Inbox WHERE PreliminaryID=@f AND PreliminarySheetID=@s",
              "@f", CLng(OBJ.ToDec(FatoraID.Text, Nothing)), "@s", DocumentType_Sheet)
             If value Is Nothing Then Return Nothing

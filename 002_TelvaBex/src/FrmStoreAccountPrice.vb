@@ -3,11 +3,11 @@ Imports System.Data.SqlClient
 Imports System.Globalization
 
 Partial Public Class FrmStoreAccountPrice
-    Private repo As SilaStoreRepository
+    Private repo As VelratoStoreRepository
     Private accountID As Long
     Private groupMode As Object = DBNull.Value
 
-    Public Shared Sub Run(owner As Form, repository As SilaStoreRepository, account As Long)
+    Public Shared Sub Run(owner As Form, repository As VelratoStoreRepository, account As Long)
         SilaStoreAvailability.RequireAvailable()
         If Not repository.CanEditAccountPrice(account) Then Throw New InvalidOperationException("تهيئة المتجر أو صلاحية الحساب غير متاحة.")
         Using form As New FrmStoreAccountPrice()

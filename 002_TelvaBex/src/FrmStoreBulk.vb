@@ -2,11 +2,11 @@ Imports DevExpress.Data
 Imports DevExpress.XtraEditors
 
 Public Class FrmStoreBulk
-    Private repo As SilaStoreRepository
+    Private repo As VelratoStoreRepository
     Private data As DataTable
 
     '''<summary>تفتح نافذة الإدارة الجماعية بعد التحقق من توفير المتجر وصلاحيات التعديل.</summary>
-    Public Shared Sub Run(owner As Form, repository As SilaStoreRepository)
+    Public Shared Sub Run(owner As Form, repository As VelratoStoreRepository)
         SilaStoreAvailability.RequireAvailable()
         Using connection = repository.Open()
             repository.Demand(connection, Nothing, "ChStorePublish")

@@ -13,11 +13,11 @@ Public Class FrmStoreHealth
     Public Const SqlAccountPage As Integer = 1
     Public Const LogPage As Integer = 2
 
-    Private repo As SilaStoreRepository
+    Private repo As VelratoStoreRepository
     Private startPage As Integer
     Private nextTestAllowed As Date = Date.MinValue
 
-    Public Shared Sub Run(owner As Form, repository As SilaStoreRepository, page As Integer)
+    Public Shared Sub Run(owner As Form, repository As VelratoStoreRepository, page As Integer)
         ' These checks run before the form is built and outside Act, so any exception from them
         ' reaches the caller.
         SilaStoreAvailability.RequireAvailable()
@@ -206,7 +206,7 @@ Public Class FrmStoreHealth
                        Dim settings = repo.Settings()
                        url = CStr(settings("Endpoint"))
                        connectorId = CType(settings("ConnectorID"), Guid)
-                       allowLocalHttp = SilaStoreRepository.AllowLocalHttp(settings)
+                       allowLocalHttp = VelratoStoreRepository.AllowLocalHttp(settings)
                        If url = "" Then Throw New InvalidOperationException("لم تُدخل بيانات الربط بعد؛ استعمل «تهيئة المتجر» ← الخطوة 2.")
                        Try
                            secret = SilaStoreSecrets.Read(repo.ConnectionString, connectorId)

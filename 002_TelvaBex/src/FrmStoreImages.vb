@@ -9,11 +9,11 @@ Imports DevExpress.XtraGrid.Views.Base
 ''' </summary>
 Public Class FrmStoreImages
 
-    Private repo As SilaStoreRepository
+    Private repo As VelratoStoreRepository
     Private service As VelratoStoreImages
     Private item As Long
 
-    Public Shared Sub Run(owner As Form, repository As SilaStoreRepository, itemID As Long)
+    Public Shared Sub Run(owner As Form, repository As VelratoStoreRepository, itemID As Long)
         SilaStoreAvailability.RequireAvailable()
         If itemID <= 0 Then Throw New InvalidOperationException("احفظ الصنف أولًا")
 

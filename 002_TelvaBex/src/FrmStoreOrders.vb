@@ -7,12 +7,12 @@ Imports DevExpress.XtraEditors
 ''' into a single sales invoice and the store is told what became of it.
 ''' </summary>
 Public Class FrmStoreOrders
-    Private repo As SilaStoreRepository
+    Private repo As VelratoStoreRepository
 
     Private Const OrdersSql As String =
         "SELECT * FROM sila_store.v1_order_results ORDER BY UpdatedAt DESC"
 
-    Public Shared Sub Run(owner As Form, repository As SilaStoreRepository)
+    Public Shared Sub Run(owner As Form, repository As VelratoStoreRepository)
         ' Availability and the permission check run before the form is built. The connection is
         ' closed before the dialog opens.
         SilaStoreAvailability.RequireAvailable()

@@ -7,11 +7,11 @@ Imports DevExpress.XtraGrid.Views.Base
 
 Public Class FrmStorePolicies
 
-    Private repo As SilaStoreRepository
+    Private repo As VelratoStoreRepository
     Private startAccount As Long
     Private loading As Boolean
 
-    Public Shared Sub Run(owner As Form, repository As SilaStoreRepository, Optional accountID As Long = 0)
+    Public Shared Sub Run(owner As Form, repository As VelratoStoreRepository, Optional accountID As Long = 0)
         SilaStoreAvailability.RequireAvailable()
         ' The permission check runs before the form is built. The connection is closed as soon as
         ' it passes.

@@ -18,7 +18,7 @@ Friend NotInheritable Class SilaFinancialCostScope
         If snapshot Is Nothing OrElse snapshot.LoadFailed OrElse snapshot.StoreUnavailable OrElse
            snapshot.UserNo <> subject.UserNo OrElse String.IsNullOrWhiteSpace(snapshot.NativeSourceBinding) OrElse
            snapshot.NativeSourceBinding <> SilaPermissionPriorPolicyStore.ReadSourceBinding(connection, transaction) Then Throw New UnauthorizedAccessException("مصدر صلاحية مركز التكلفة غير مطابق.")
-        Dim cmd = SilaStoreRepository.Table(connection, transaction, "SELECT ISNULL(TreeCostID,0) TreeCostID FROM dbo.TblUser WITH(HOLDLOCK) WHERE UserNo=@u", "@u", subject.UserNo)
+        Dim cmd = VelratoStoreRepository.Table(connection, transaction, "SELECT ISNULL(TreeCostID,0) TreeCostID FROM dbo.TblUser WITH(HOLDLOCK) WHERE UserNo=@u", "@u", subject.UserNo)
         If cmd.Rows.Count <> 1 Then
             ' User 0 with no card row gets 0. Any other user, or duplicate rows, fails instead of
             ' guessing.
@@ -30,7 +30,7 @@ Friend NotInheritable Class SilaFinancialCostScope
         ' before the work branch is checked.
         If Not SilaBranchSession.ReadFeatureEnabled(connection, transaction) OrElse cardCost = 0 Then Return cardCost
         If workBranch <= 0 Then Throw New UnauthorizedAccessException("فرع العمل غير محدد.")
-        Dim branches = SilaStoreRepository.Table(connection, transaction, "SELECT BranchID,ISNULL(IsMainBranch,0) IsMainBranch,ISNULL(HideBranch,0) HideBranch,ISNULL(DefaultTreeCostID,0) DefaultTreeCostID FROM dbo.TblBranch WITH(HOLDLOCK) WHERE Del=0")
+        Dim branches = VelratoStoreRepository.Table(connection, transaction, "SELECT BranchID,ISNULL(IsMainBranch,0) IsMainBranch,ISNULL(HideBranch,0) HideBranch,ISNULL(DefaultTreeCostID,0) DefaultTreeCostID FROM dbo.TblBranch WITH(HOLDLOCK) WHERE Del=0")
         Dim mainBranchId As Long = 0, mainBranchCount As Integer = 0
         For Each row As DataRow In branches.Rows
             If Convert.ToBoolean(row("IsMainBranch"), Globalization.CultureInfo.InvariantCulture) Then
@@ -80,7 +80,7 @@ Friend NotInheritable Class SilaCapturedFinancialRead
         Try
             connection.Open()
             transaction = connection.BeginTransaction(IsolationLevel.Serializable)
-            If context.IsWeb Then SilaStoreRepository.Exec(connection, transaction, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@session", "@session", context.WebSessionID)
+            If context.IsWeb Then VelratoStoreRepository.Exec(connection, transaction, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@session", "@session", context.WebSessionID)
             ' The company lock is taken before the generation and binding checks, so they cannot
             ' change between the check and the report queries.
             SilaPermissionPriorPolicyStore.LockCompanyForRead(connection, transaction)

@@ -60,8 +60,8 @@ Public NotInheritable Class SilaAiCatalogReports
         Dim b As New SqlConnectionStringBuilder(cs) With {.Pooling = False}
         Using conn As New SqlConnection(b.ConnectionString)
             conn.Open()
-            SilaStoreRepository.Exec(conn, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s", "@s", session.ToString())
-            Return SilaStoreRepository.Table(conn, Nothing,
+            VelratoStoreRepository.Exec(conn, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s", "@s", session.ToString())
+            Return VelratoStoreRepository.Table(conn, Nothing,
                 "SELECT ReportKey,GroupKey,Title,Params,Source FROM sila_web.v1_report_catalog ORDER BY GroupKey,SortOrder,ReportKey")
         End Using
     End Function

@@ -199,7 +199,7 @@ Public NotInheritable Class SilaAiCollection
             sql.Open()
             ' The customer root is the first TblTreeStatic row by IDNumber. A null value means no
             ' customer root is configured.
-            Dim value = SilaStoreRepository.Scalar(sql, Nothing, "SELECT TOP(1) TreeID_Customer FROM dbo.TblTreeStatic ORDER BY IDNumber")
+            Dim value = VelratoStoreRepository.Scalar(sql, Nothing, "SELECT TOP(1) TreeID_Customer FROM dbo.TblTreeStatic ORDER BY IDNumber")
             If value Is Nothing OrElse IsDBNull(value) Then Throw New InvalidOperationException("حساب العملاء الرئيسي غير مضبوط.")
             debtors = Convert.ToInt64(value, CultureInfo.InvariantCulture)
         End Using
@@ -227,7 +227,7 @@ Public NotInheritable Class SilaAiCollection
                 Dim accountId = Convert.ToInt64(row("TreeID"), CultureInfo.InvariantCulture)
                 ' The card must resolve to exactly one non-deleted row. Any other count aborts the
                 ' whole list, not only this account.
-                Dim card = SilaStoreRepository.Table(sql, Nothing, "SELECT ContCode,MobileNo FROM dbo.TblTree WHERE TreeID=@id AND ISNULL(Del,0)<>1", "@id", accountId)
+                Dim card = VelratoStoreRepository.Table(sql, Nothing, "SELECT ContCode,MobileNo FROM dbo.TblTree WHERE TreeID=@id AND ISNULL(Del,0)<>1", "@id", accountId)
                 If card.Rows.Count <> 1 Then Throw New InvalidOperationException("تغيرت بطاقة الحساب أثناء تجهيز القائمة.")
                 result.Add(New JObject From {
                     {"account_id", accountId},

@@ -304,7 +304,7 @@ Public NotInheritable Class SilaAiDocumentSender
         Dim snapshot = SilaPermissionEvaluator.SnapshotForSource(actor, source, generation)
         If snapshot Is Nothing OrElse snapshot.UserNo <> actor OrElse snapshot.LoadFailed OrElse snapshot.StoreUnavailable OrElse
            snapshot.NativeSourceBinding <> SilaPermissionPriorPolicyStore.ReadSourceBinding(c, tx) Then Return False
-        Dim userRows = SilaStoreRepository.Table(c, tx,
+        Dim userRows = VelratoStoreRepository.Table(c, tx,
             "SELECT g.*,u.UserNo FROM dbo.TblUser u JOIN dbo.TblSecurity g ON g.GroupNo=u.GroupNo WHERE u.UserNo=@u",
             "@u", actor).Rows
         If userRows.Count <> 1 Then Return False
@@ -636,7 +636,7 @@ Public NotInheritable Class SilaAiDocumentSender
     ''' </summary>
     Private Shared Function ReadSendAuthority(c As SqlConnection, tx As SqlTransaction, request As Guid,
                                               actor As Long, source As String) As SilaAiArtifactAuthority.Snapshot
-        Dim rows = SilaStoreRepository.Table(c, tx,
+        Dim rows = VelratoStoreRepository.Table(c, tx,
             "SELECT BatchJson FROM dbo.SilaAiPendingDraft WHERE DraftID=@id AND UserNo=@u AND Del=0 " &
             "AND State IN('pending','partial','saved')", "@id", request, "@u", actor).Rows
         If rows.Count <> 1 Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED")
@@ -661,10 +661,10 @@ Public NotInheritable Class SilaAiDocumentSender
     Friend Shared Sub VerifyQueuedSource(c As SqlConnection, tx As SqlTransaction, request As SilaWhatsAppEnqueueRequest)
         If Not request.UserId.HasValue Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED")
         SilaAiArtifactAuthority.VerifyWithin(ReadSendAuthority(c, tx, request.RequestId, request.UserId.Value, request.SourceId), c, tx)
-        Dim p = JObject.Parse(CStr(SilaStoreRepository.Scalar(c, tx,
+        Dim p = JObject.Parse(CStr(VelratoStoreRepository.Scalar(c, tx,
             "SELECT BatchJson FROM dbo.SilaAiPendingDraft WHERE DraftID=@id AND UserNo=@u AND Del=0",
             "@id", request.RequestId, "@u", request.UserId.Value)))("send").ToObject(Of Pending)()
-        Dim account = SilaStoreRepository.Table(c, tx,
+        Dim account = VelratoStoreRepository.Table(c, tx,
             "SELECT ContCode,MobileNo FROM dbo.TblTree WITH(UPDLOCK,HOLDLOCK) WHERE TreeID=@id AND ISNULL(Del,0)=0",
             "@id", p.AccountId).Rows
         If account.Count <> 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE")
@@ -697,7 +697,7 @@ Public NotInheritable Class SilaAiDocumentSender
         If p.Channel <> "whatsapp" Then Return Nothing
         Using c As New SqlConnection(SilaSqlExecutor.GetConnectionString())
             c.Open()
-            Dim rows = SilaStoreRepository.Table(c, Nothing,
+            Dim rows = VelratoStoreRepository.Table(c, Nothing,
                 "IF OBJECT_ID(N'dbo.TblWhatsAppOutbox',N'U') IS NOT NULL SELECT JobStatus FROM dbo.TblWhatsAppOutbox " &
                 "WHERE RequestId=@id AND CreatedByUser=@u AND SourceKind=@kind AND SourceId=@source",
                     "@id", Guid.Parse(p.Token), "@u", p.UserNo, "@kind", SourceKind(p), "@source", SourceIdentity(p)).Rows

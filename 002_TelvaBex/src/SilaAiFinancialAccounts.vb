@@ -82,7 +82,7 @@ Friend NotInheritable Class SilaAiFinancialAccounts
         Dim level As Integer
         Using connection As New SqlClient.SqlConnection(connectionString)
             connection.Open()
-            Dim value = SilaStoreRepository.Scalar(connection, Nothing, "SELECT TreeLevel FROM dbo.TblTree WHERE TreeID=@id AND ISNULL(Del,0)<>1", "@id", root)
+            Dim value = VelratoStoreRepository.Scalar(connection, Nothing, "SELECT TreeLevel FROM dbo.TblTree WHERE TreeID=@id AND ISNULL(Del,0)<>1", "@id", root)
             If value Is Nothing OrElse IsDBNull(value) Then Return Nothing
             ' The report level is one below the root. For example, a root stored at TreeLevel 2 is
             ' read at level 3.
@@ -131,7 +131,7 @@ Friend NotInheritable Class SilaAiFinancialAccounts
             connection.Open()
             ' The only concatenated parts are the fixed identifiers from the Select Case. The user
             ' text goes in through @name. TOP(2) is enough to detect ambiguity.
-            Dim matches = SilaStoreRepository.Table(
+            Dim matches = VelratoStoreRepository.Table(
                 connection, Nothing,
                 "SELECT TOP(2) " & idColumn & " FROM dbo." & table & " WHERE " & nameColumn & "=@name AND ISNULL(Del,0)=0 ORDER BY " & idColumn,
                 "@name", rawName)
@@ -165,7 +165,7 @@ Friend NotInheritable Class SilaAiFinancialAccounts
                 c0.Open()
                 ' The customer root is the TreeID_Customer of the first TblTreeStatic row by
                 ' IDNumber.
-                Dim r0 = SilaStoreRepository.Scalar(
+                Dim r0 = VelratoStoreRepository.Scalar(
                     c0, Nothing, "SELECT TOP(1) TreeID_Customer FROM dbo.TblTreeStatic ORDER BY IDNumber")
                 If r0 Is Nothing OrElse IsDBNull(r0) Then _
                     Return SilaAiFinancialReadPolicy.Unverified(
@@ -209,7 +209,7 @@ Friend NotInheritable Class SilaAiFinancialAccounts
         If Not debtorsMeasure AndAlso tree > 0 Then
             Using c As New SqlClient.SqlConnection(connectionString)
                 c.Open()
-                Dim lv = SilaStoreRepository.Scalar(
+                Dim lv = VelratoStoreRepository.Scalar(
                     c, Nothing, "SELECT TreeLevel FROM dbo.TblTree WHERE TreeID=@id AND ISNULL(Del,0)<>1", "@id", tree)
                 If lv Is Nothing OrElse IsDBNull(lv) Then _
                     Return SilaAiFinancialReadPolicy.Unverified("مستوى الحساب غير متاح.")

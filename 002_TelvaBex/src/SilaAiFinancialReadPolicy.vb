@@ -130,11 +130,11 @@ Friend NotInheritable Class SilaAiFinancialReadPolicy
         Dim b As New SqlClient.SqlConnectionStringBuilder(ctx.ConnectionString) With {.Pooling = False}
         Using db As New SqlClient.SqlConnection(b.ConnectionString)
             db.Open()
-            SilaStoreRepository.Exec(db, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s,@read_only=1", "@s", sessionId.ToString())
+            VelratoStoreRepository.Exec(db, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s,@read_only=1", "@s", sessionId.ToString())
             ' The branch lookup and the cost resolution run in one serializable transaction, so
             ' both read the same data.
             Using tx = db.BeginTransaction(IsolationLevel.Serializable)
-                Dim dimensions = SilaStoreRepository.Table(db, tx, "SELECT d.CurrentBranchID FROM sila_web.v1_ctx() c CROSS APPLY sila_web.v1_core_dimension_context(c.SessionID) d WHERE c.UserNo=@u AND c.SessionID=@s", "@u", subject.UserNo, "@s", sessionId)
+                Dim dimensions = VelratoStoreRepository.Table(db, tx, "SELECT d.CurrentBranchID FROM sila_web.v1_ctx() c CROSS APPLY sila_web.v1_core_dimension_context(c.SessionID) d WHERE c.UserNo=@u AND c.SessionID=@s", "@u", subject.UserNo, "@s", sessionId)
                 ' Zero or several matching sessions refuse rather than picking one.
                 If dimensions.Rows.Count <> 1 Then Throw New UnauthorizedAccessException("جلسة مصدر التقرير غير متاحة.")
                 Dim cost = SilaFinancialCostScope.EffectiveCardCost(db, tx, subject, Convert.ToInt64(dimensions.Rows(0)(0), CultureInfo.InvariantCulture))

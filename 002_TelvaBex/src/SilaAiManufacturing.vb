@@ -30,7 +30,7 @@ Friend NotInheritable Class SilaAiManufacturing
     Public Shared Function HasRecipe(connectionString As String, itemId As Long) As Boolean
         Using c As New Data.SqlClient.SqlConnection(connectionString)
             c.Open()
-            Return Convert.ToInt32(SilaStoreRepository.Scalar(
+            Return Convert.ToInt32(VelratoStoreRepository.Scalar(
                 c, Nothing, "SELECT COUNT(*) FROM dbo.TblTarkeba WHERE MontajID=@i", "@i", itemId),
                 Globalization.CultureInfo.InvariantCulture) > 0
         End Using
@@ -146,7 +146,7 @@ Friend NotInheritable Class SilaAiManufacturing
                     ' With UnitId above 0 only that unit qualifies. Otherwise the smallest
                     ' positive factor wins, then the default unit, then the lowest id. Example:
                     ' factors 1 and 12 give the factor-1 unit.
-                    Dim unit As Data.DataTable = SilaStoreRepository.Table(
+                    Dim unit As Data.DataTable = VelratoStoreRepository.Table(
                         c, tx,
                         "SELECT TOP(1) UnitID,UnitKmia,(SELECT ItemName FROM dbo.TblItem WHERE ItemID=@i) ItemName " &
                         "FROM dbo.TblUnity WHERE ItemID=@i AND UnitKmia>0" &
@@ -178,7 +178,7 @@ Friend NotInheritable Class SilaAiManufacturing
                 End If
                 ' Requires a dbo table whose identity column is FatoraID, so SCOPE_IDENTITY
                 ' returns the new invoice id.
-                If Convert.ToInt32(SilaStoreRepository.Scalar(
+                If Convert.ToInt32(VelratoStoreRepository.Scalar(
                        c, tx,
                        "SELECT COUNT(*) FROM sys.identity_columns c " &
                        "JOIN sys.tables t ON t.object_id=c.object_id " &
@@ -187,12 +187,12 @@ Friend NotInheritable Class SilaAiManufacturing
                        "@n", bookTable), Globalization.CultureInfo.InvariantCulture) <> 1 Then
                     Throw New InvalidOperationException("جدول أرقام دفتر التصنيع لا يحتوي هوية الفاتورة الصحيحة.")
                 End If
-                Dim invoiceId As Long = Convert.ToInt64(SilaStoreRepository.Scalar(
+                Dim invoiceId As Long = Convert.ToInt64(VelratoStoreRepository.Scalar(
                     c, tx, "INSERT dbo.[" & bookTable & "](SaveUser) VALUES(@u); SELECT CONVERT(bigint,SCOPE_IDENTITY());", "@u", userNo), Globalization.CultureInfo.InvariantCulture)
                 ' UPDLOCK,HOLDLOCK keep the last number of this sheet locked until commit. Two
                 ' saves then cannot both derive the same next number.
                 Dim previousNo As String = Convert.ToString(
-                    SilaStoreRepository.Scalar(c, tx,
+                    VelratoStoreRepository.Scalar(c, tx,
                         "SELECT TOP(1) DocumentNo FROM dbo.TblFatora WITH(UPDLOCK,HOLDLOCK) " &
                         "WHERE DocumentType=@s ORDER BY FatoraID DESC", "@s", sheetId),
                     Globalization.CultureInfo.InvariantCulture)
@@ -200,7 +200,7 @@ Friend NotInheritable Class SilaAiManufacturing
                     c, tx, sheetId, TelvaBexModule.GetNextSerial(previousNo), Nothing)
                 ' An empty number falls back to the reserved invoice id.
                 If String.IsNullOrWhiteSpace(sheetNo) Then sheetNo = invoiceId.ToString(Globalization.CultureInfo.InvariantCulture)
-                Dim currency = SilaStoreRepository.Scalar(
+                Dim currency = VelratoStoreRepository.Scalar(
                     c, tx, "SELECT TOP(1) ISNULL(CurrID,1) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber")
                 Dim opened As DateTime = DateTime.Now
                 ' Keys are case-insensitive. DocumentWait 1 saves the order as pending, and all
@@ -230,7 +230,7 @@ Friend NotInheritable Class SilaAiManufacturing
                 ' The request row keyed by effectId is updated in the same transaction as the
                 ' order. The document and its awaiting_approval state commit or roll back
                 ' together.
-                SilaStoreRepository.Exec(c, tx,
+                VelratoStoreRepository.Exec(c, tx,
                     "UPDATE sila_web.Request SET State='awaiting_approval',SheetID=@sheet," &
                     "DocumentID=@document,DocumentNo=@number,Attempts=Attempts+1,ProcessedUtc=SYSUTCDATETIME() " &
                     "WHERE RequestID=@id",

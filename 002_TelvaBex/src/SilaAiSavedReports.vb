@@ -45,7 +45,7 @@ Public NotInheritable Class SilaAiSavedReports
             c.Open()
             ' OBJECT_ID returns NULL when the table is missing. Every action then stops with a
             ' message instead of failing on the first query.
-            If IsDBNull(SilaStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'dbo.SilaAiSavedReport',N'U')")) Then
+            If IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'dbo.SilaAiSavedReport',N'U')")) Then
                 Return SilaAgentToolResult.Fail("التقارير المحفوظة تحتاج تحديث قاعدة البيانات من البرنامج أولًا.")
             End If
 
@@ -53,7 +53,7 @@ Public NotInheritable Class SilaAiSavedReports
                 Case "list"
                     ' The list shows the user's own rows and company rows (owner 0), so the
                     ' same name can appear twice.
-                    Dim dt = SilaStoreRepository.Table(c, Nothing,
+                    Dim dt = VelratoStoreRepository.Table(c, Nothing,
                         "SELECT ReportName,OwnerUserNo,Definition,RunCount FROM dbo.SilaAiSavedReport WHERE Del=0 AND OwnerUserNo IN(0,@u) ORDER BY ReportName",
                         "@u", userNo)
                     If dt.Rows.Count = 0 Then
@@ -84,7 +84,7 @@ Public NotInheritable Class SilaAiSavedReports
                     ' Save is an upsert keyed on owner and name among rows with Del=0. Saving
                     ' an existing name overwrites its Definition. A soft-deleted row never
                     ' matches, so a deleted name gets a fresh row.
-                    SilaStoreRepository.Exec(c, Nothing,
+                    VelratoStoreRepository.Exec(c, Nothing,
                         "UPDATE dbo.SilaAiSavedReport SET Definition=@d,EditUser=@u,EditDate=@date,EditTime=@time " &
                         "WHERE Del=0 AND OwnerUserNo=@o AND ReportName=@n; " &
                         "IF @@ROWCOUNT=0 INSERT dbo.SilaAiSavedReport(ReportName,OwnerUserNo,Definition,SaveUser,SaveDate,SaveTime) VALUES(@n,@o,@d,@u,@date,@time)",
@@ -98,7 +98,7 @@ Public NotInheritable Class SilaAiSavedReports
                     ' ORDER BY OwnerUserNo DESC picks the user's own report over a company
                     ' report (owner 0) with the same name, so a personal copy hides the
                     ' company one for run and delete.
-                    Dim dt = SilaStoreRepository.Table(c, Nothing,
+                    Dim dt = VelratoStoreRepository.Table(c, Nothing,
                         "SELECT TOP(1) SavedReportID,OwnerUserNo,Definition FROM dbo.SilaAiSavedReport " &
                         "WHERE Del=0 AND OwnerUserNo IN(0,@u) AND ReportName=@n ORDER BY OwnerUserNo DESC",
                         "@u", userNo, "@n", name)
@@ -113,14 +113,14 @@ Public NotInheritable Class SilaAiSavedReports
                         End If
                         Dim del = Date.Now
                         ' Delete is soft (Del=1) and touches only this saved-report row.
-                        SilaStoreRepository.Exec(c, Nothing,
+                        VelratoStoreRepository.Exec(c, Nothing,
                             "UPDATE dbo.SilaAiSavedReport SET Del=1,DeleteUser=@u,DeleteDate=@date,DeleteTime=@time WHERE SavedReportID=@id",
                             "@u", userNo, "@date", del.Date, "@time", del.TimeOfDay, "@id", id)
                         Return SilaAgentToolResult.Text("حُذف التقرير المحفوظ «" & name & "» من قائمة التقارير (لا يمس أي بيانات).", 0)
                     End If
                     ' RunCount and LastRunAt are bumped before Replay, so runs that then fail
                     ' are counted too.
-                    SilaStoreRepository.Exec(c, Nothing,
+                    VelratoStoreRepository.Exec(c, Nothing,
                         "UPDATE dbo.SilaAiSavedReport SET RunCount=RunCount+1,LastRunAt=SYSDATETIME() WHERE SavedReportID=@id", "@id", id)
                     Return Replay(ctx, JObject.Parse(Convert.ToString(dt.Rows(0)("Definition"), Globalization.CultureInfo.InvariantCulture)), args)
             End Select

@@ -260,7 +260,7 @@ Public NotInheritable Class SilaAiSchedules
         Using cn As New SqlConnection(connectionString)
             cn.Open()
             ' The session expires by itself after 15 minutes in case the revoke below never runs.
-            SilaStoreRepository.Exec(cn, Nothing,
+            VelratoStoreRepository.Exec(cn, Nothing,
                 "INSERT sila_web.Session(SessionID,UserNo,ExpiresUtc,ClientLabel) VALUES(@s,@u,DATEADD(minute,15,SYSUTCDATETIME()),N'sila-ai-schedule')",
                 New Object() {"@s", session, "@u", CLng(uno)})
         End Using
@@ -300,7 +300,7 @@ Public NotInheritable Class SilaAiSchedules
                 cn.Open()
                 ' RevokedReason is set through sp_executesql so the batch still compiles where
                 ' that column does not exist.
-                SilaStoreRepository.Exec(cn, Nothing,
+                VelratoStoreRepository.Exec(cn, Nothing,
                     "UPDATE sila_web.Session SET RevokedUtc=SYSUTCDATETIME() WHERE SessionID=@s; " &
                     "IF COL_LENGTH(N'sila_web.Session',N'RevokedReason') IS NOT NULL EXEC sys.sp_executesql N'UPDATE sila_web.Session SET RevokedReason=''ai.schedule'' WHERE SessionID=@s',N'@s uniqueidentifier',@s",
                     New Object() {"@s", session})
@@ -362,7 +362,7 @@ Public NotInheritable Class SilaAiSchedules
                     Dim nm As String = If(String.IsNullOrWhiteSpace(att.DocumentFileName), System.IO.Path.GetFileName(filePath), att.DocumentFileName)
                     Using cn As New SqlConnection(connectionString)
                         cn.Open()
-                        SilaStoreRepository.Exec(cn, Nothing,
+                        VelratoStoreRepository.Exec(cn, Nothing,
                             "INSERT sila_web.PrintJob(JobID,UserNo,Kind,State,PaperName,Pdf,DoneUtc) VALUES(@id,@u,'assistant','done','A4',@p,SYSUTCDATETIME()); " &
                             "IF COL_LENGTH(N'sila_web.PrintJob',N'FileName') IS NOT NULL EXEC sys.sp_executesql N'UPDATE sila_web.PrintJob SET FileName=@f,Output=@o WHERE JobID=@id',N'@f nvarchar(200),@o varchar(10),@id uniqueidentifier',@f,@o,@id",
                             New Object() {"@id", jid, "@u", CLng(userNo), "@p", System.IO.File.ReadAllBytes(filePath),

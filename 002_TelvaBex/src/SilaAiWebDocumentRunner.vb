@@ -51,7 +51,7 @@ Friend NotInheritable Class SilaAiWebDocumentRunner
                 Using tx = connection.BeginTransaction(If(serializable, IsolationLevel.Serializable, IsolationLevel.ReadCommitted))
                     ' Approvals always run serializable even when the caller did not ask for it,
                     ' so the level is raised inside the transaction that is already open.
-                    If needsSerializable AndAlso Not serializable Then SilaStoreRepository.Exec(connection, tx, "SET TRANSACTION ISOLATION LEVEL SERIALIZABLE")
+                    If needsSerializable AndAlso Not serializable Then VelratoStoreRepository.Exec(connection, tx, "SET TRANSACTION ISOLATION LEVEL SERIALIZABLE")
                     Dim row = BeginEffect(connection, tx, result.RequestId, userNo, webSession, kind, documentJson)
                     ' An already completed request returns its stored result and does no new work.
                     If IsCompletedEffect(row) Then
@@ -59,12 +59,12 @@ Friend NotInheritable Class SilaAiWebDocumentRunner
                         tx.Commit()
                         Return result
                     End If
-                    Dim released = SilaStoreRepository.Table(connection, tx,
+                    Dim released = VelratoStoreRepository.Table(connection, tx,
                         "SELECT * FROM sila_web.Settings WHERE Id=1 AND Enabled=1").Rows
                     ' Documents are saved only when the settings row with Id 1 is enabled.
                     If released.Count = 0 Then Throw New SilaWebRejection("WEB_DISABLED", "")
                     Dim outcome = SilaWebRequests.Execute(connection, tx, row, released(0), connectionString)
-                    SilaStoreRepository.Exec(connection, tx,
+                    VelratoStoreRepository.Exec(connection, tx,
                         "UPDATE sila_web.Request SET State=@st,SheetID=@s,DocumentID=@d,DocumentNo=@n,QaidID=@q,Attempts=Attempts+1,ProcessedUtc=SYSUTCDATETIME() WHERE RequestID=@id",
                         "@st", If(outcome.State <> "", outcome.State, If(outcome.Posted, "done", "awaiting_approval")),
                         "@s", outcome.SheetID, "@d", outcome.DocumentID, "@n", outcome.DocumentNo,
@@ -114,7 +114,7 @@ Friend NotInheritable Class SilaAiWebDocumentRunner
                 ' swallowed so the original code is returned. Code and field are cut to 150 and
                 ' 200 characters.
                 Try
-                    SilaStoreRepository.Exec(connection, Nothing,
+                    VelratoStoreRepository.Exec(connection, Nothing,
                         "UPDATE sila_web.Request SET State='failed',ErrorCode=@c,ErrorField=@f,Attempts=Attempts+1,ProcessedUtc=SYSUTCDATETIME() WHERE RequestID=@id AND State='processing'",
                         "@c", result.Code.Substring(0, Math.Min(150, result.Code.Length)),
                         "@f", result.Field.Substring(0, Math.Min(200, result.Field.Length)), "@id", result.RequestId)
@@ -126,7 +126,7 @@ Friend NotInheritable Class SilaAiWebDocumentRunner
                 ' level cannot leak into another caller.
                 If needsSerializable Then
                     Try
-                        SilaStoreRepository.Exec(connection, Nothing, "SET TRANSACTION ISOLATION LEVEL READ COMMITTED")
+                        VelratoStoreRepository.Exec(connection, Nothing, "SET TRANSACTION ISOLATION LEVEL READ COMMITTED")
                     Catch
                         SqlClient.SqlConnection.ClearPool(connection)
                     End Try
@@ -153,8 +153,8 @@ Friend NotInheritable Class SilaAiWebDocumentRunner
 
     Friend Shared Function BeginEffect(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, id As Guid, actor As Long, session As Guid, kind As String, payload As String) As DataRow
         If id = Guid.Empty OrElse session = Guid.Empty OrElse actor <= 0 Then Throw New SilaWebRejection("WEB_SESSION_REQUIRED", "")
-        SilaStoreRepository.Exec(c, tx, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@session", "@session", session)
-        Dim userValue = SilaStoreRepository.Scalar(c, tx, "SELECT UserNo FROM sila_web.v1_ctx()")
+        VelratoStoreRepository.Exec(c, tx, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@session", "@session", session)
+        Dim userValue = VelratoStoreRepository.Scalar(c, tx, "SELECT UserNo FROM sila_web.v1_ctx()")
         ' The session context must resolve to the same user who is calling; otherwise the session
         ' is rejected.
         If userValue Is Nothing OrElse IsDBNull(userValue) OrElse Convert.ToInt64(userValue, Globalization.CultureInfo.InvariantCulture) <> actor Then Throw New SilaWebRejection("WEB_SESSION_INVALID", "")
@@ -162,9 +162,9 @@ Friend NotInheritable Class SilaAiWebDocumentRunner
         ' transaction, so it is released on commit or rollback. If it is not granted within 15000
         ' ms, sp_getapplock returns a negative value and error 51411 is raised with
         ' WEB_REQUEST_CONFLICT.
-        SilaStoreRepository.Exec(c, tx, "DECLARE @lock int; EXEC @lock=sys.sp_getapplock @Resource=@key,@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=15000; IF @lock<0 THROW 51411,'WEB_REQUEST_CONFLICT',1;", "@key", "SilaAi.Effect:" & id.ToString("D"))
+        VelratoStoreRepository.Exec(c, tx, "DECLARE @lock int; EXEC @lock=sys.sp_getapplock @Resource=@key,@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=15000; IF @lock<0 THROW 51411,'WEB_REQUEST_CONFLICT',1;", "@key", "SilaAi.Effect:" & id.ToString("D"))
         ' UPDLOCK with HOLDLOCK keeps the row, or the gap where it would go, locked until commit.
-        Dim existing = SilaStoreRepository.Table(c, tx, "SELECT * FROM sila_web.Request WITH(UPDLOCK,HOLDLOCK) WHERE RequestID=@id", "@id", id).Rows
+        Dim existing = VelratoStoreRepository.Table(c, tx, "SELECT * FROM sila_web.Request WITH(UPDLOCK,HOLDLOCK) WHERE RequestID=@id", "@id", id).Rows
         If existing.Count > 0 Then
             Dim row = existing(0)
             ' A replayed id must match the stored user, session, kind and exact payload text,
@@ -178,13 +178,13 @@ Friend NotInheritable Class SilaAiWebDocumentRunner
                 If Convert.ToString(row("State"), Globalization.CultureInfo.InvariantCulture) = "cancelled" Then Throw New SilaWebRejection("WEB_REQUEST_CONFLICT", "")
                 ' A failed attempt may be retried, so its state is reset and its old error is
                 ' cleared. A cancelled request may not be retried.
-                SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.Request SET State='processing',ErrorCode=NULL,ErrorField=NULL WHERE RequestID=@id", "@id", id)
+                VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.Request SET State='processing',ErrorCode=NULL,ErrorField=NULL WHERE RequestID=@id", "@id", id)
             End If
             Return row
         End If
-        SilaStoreRepository.Exec(c, tx, "INSERT sila_web.Request(RequestID,UserNo,SessionID,Kind,Payload,PayloadHash,State) VALUES(@id,@u,@s,@k,@p,HASHBYTES('SHA2_256',@p),'processing')",
+        VelratoStoreRepository.Exec(c, tx, "INSERT sila_web.Request(RequestID,UserNo,SessionID,Kind,Payload,PayloadHash,State) VALUES(@id,@u,@s,@k,@p,HASHBYTES('SHA2_256',@p),'processing')",
             "@id", id, "@u", actor, "@s", session, "@k", kind, "@p", payload)
-        Return SilaStoreRepository.Table(c, tx, "SELECT * FROM sila_web.Request WHERE RequestID=@id", "@id", id).Rows(0)
+        Return VelratoStoreRepository.Table(c, tx, "SELECT * FROM sila_web.Request WHERE RequestID=@id", "@id", id).Rows(0)
     End Function
 
     Friend Shared Function IsCompletedEffect(row As DataRow) As Boolean
@@ -205,13 +205,13 @@ Friend NotInheritable Class SilaAiWebDocumentRunner
     Private Shared Sub WriteHistory(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction,
                                     userNo As Long, outcome As SilaWebRequests.Outcome, kind As String)
         ' History is skipped when the table does not exist; OBJECT_ID returns NULL in that case.
-        If IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID('dbo.TblUserHitory')")) Then Return
+        If IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID('dbo.TblUserHitory')")) Then Return
         Dim now = Date.Now
         Dim action = If(outcome.HistoryText <> "", outcome.HistoryText, If(String.Equals(kind, "journal.post", StringComparison.Ordinal), "ترحيل من سيلا AI", If(outcome.Posted, "حفظ واعتماد من سيلا AI", "حفظ معلّق من سيلا AI")))
         Dim label = If(outcome.DocumentNo <> "", outcome.DocumentNo, "#" & outcome.DocumentID.ToString(Globalization.CultureInfo.InvariantCulture))
         ' A HistoryDocumentID of zero or more is used as given; a negative value falls back to
         ' DocumentID.
-        SilaStoreRepository.Exec(c, tx, "INSERT dbo.TblUserHitory(DocumentType,DocumentID,HarakaType,EventDate,EventTime,HarakaWasf,UserNo,ComputerName) VALUES(@t,@d,@h,@date,@time,@w,@u,N'SilaAi')",
+        VelratoStoreRepository.Exec(c, tx, "INSERT dbo.TblUserHitory(DocumentType,DocumentID,HarakaType,EventDate,EventTime,HarakaWasf,UserNo,ComputerName) VALUES(@t,@d,@h,@date,@time,@w,@u,N'SilaAi')",
             "@t", outcome.SheetID, "@d", If(outcome.HistoryDocumentID >= 0, outcome.HistoryDocumentID, outcome.DocumentID), "@h", action, "@date", now.Date, "@time", now.TimeOfDay,
             "@w", If(outcome.HistoryWasf <> "", outcome.HistoryWasf, kind & " " & label), "@u", userNo)
     End Sub
@@ -223,10 +223,10 @@ Friend NotInheritable Class SilaAiWebDocumentRunner
         ' origin.
         If family Is Nothing AndAlso Not OriginFamily.TryGetValue(kind, family) Then Return
         If outcome.DocumentID <= 0 OrElse outcome.SheetID <= 0 Then Return
-        If IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID('sila_web.DocumentOrigin')")) Then Return
+        If IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID('sila_web.DocumentOrigin')")) Then Return
         ' The first origin recorded for a document is kept; later requests for the same sheet and
         ' document add nothing.
-        SilaStoreRepository.Exec(c, tx, "IF NOT EXISTS(SELECT 1 FROM sila_web.DocumentOrigin WHERE SheetID=@s AND DocumentID=@d) INSERT sila_web.DocumentOrigin(SheetID,DocumentID,Family,UserNo,RequestID) VALUES(@s,@d,@f,@u,@r)",
+        VelratoStoreRepository.Exec(c, tx, "IF NOT EXISTS(SELECT 1 FROM sila_web.DocumentOrigin WHERE SheetID=@s AND DocumentID=@d) INSERT sila_web.DocumentOrigin(SheetID,DocumentID,Family,UserNo,RequestID) VALUES(@s,@d,@f,@u,@r)",
             "@s", outcome.SheetID, "@d", outcome.DocumentID, "@f", family, "@u", userNo, "@r", request)
     End Sub
 
@@ -236,8 +236,8 @@ Friend NotInheritable Class SilaAiWebDocumentRunner
             Dim branchId As Long = 0
             ' The branch filter applies only when the context function exists and returns exactly
             ' one non-null row.
-            If webSession <> Guid.Empty AndAlso Not IsDBNull(SilaStoreRepository.Scalar(connection, Nothing, "SELECT OBJECT_ID('sila_web.v1_core_dimension_context')")) Then
-                Dim dimensions = SilaStoreRepository.Table(connection, Nothing, "SELECT CurrentBranchID FROM sila_web.v1_core_dimension_context(@s)", "@s", webSession)
+            If webSession <> Guid.Empty AndAlso Not IsDBNull(VelratoStoreRepository.Scalar(connection, Nothing, "SELECT OBJECT_ID('sila_web.v1_core_dimension_context')")) Then
+                Dim dimensions = VelratoStoreRepository.Table(connection, Nothing, "SELECT CurrentBranchID FROM sila_web.v1_core_dimension_context(@s)", "@s", webSession)
                 If dimensions.Rows.Count = 1 AndAlso Not IsDBNull(dimensions.Rows(0)(0)) Then
                     branchId = Convert.ToInt64(dimensions.Rows(0)(0), Globalization.CultureInfo.InvariantCulture)
                 End If
@@ -245,7 +245,7 @@ Friend NotInheritable Class SilaAiWebDocumentRunner
             ' Sheets with branch 0 are visible in every branch. A sheet is allowed when any of the
             ' user's groups is linked to it, whether that is the user's own group (when above 0)
             ' or one of the security-role groups.
-            Return SilaStoreRepository.Table(connection, Nothing,
+            Return VelratoStoreRepository.Table(connection, Nothing,
                 "SELECT s.SheetID,s.SheetName,ISNULL(s.EsalCurrID,0) EsalCurrID,ISNULL(s.QaidCurrID,0) QaidCurrID,ISNULL(s.FatoraCurrID,0) FatoraCurrID " &
                 "FROM dbo.TblSheet s WHERE s.DocumentType=@k AND ISNULL(s.Del,0)=0 " & If(branchId > 0, "AND ISNULL(s.BranchID,0) IN(0,@b) ", "") &
                 "AND EXISTS(SELECT 1 FROM dbo.TblGroupAndSheet g WHERE g.SheetID=s.SheetID AND g.GroupNo IN(" &
@@ -257,7 +257,7 @@ Friend NotInheritable Class SilaAiWebDocumentRunner
     Public Shared Function BaseCurrency(connectionString As String) As Integer
         Using connection As New SqlClient.SqlConnection(connectionString)
             connection.Open()
-            Dim value = SilaStoreRepository.Scalar(connection, Nothing,
+            Dim value = VelratoStoreRepository.Scalar(connection, Nothing,
             "SELECT TOP(1) ISNULL(CurrID,1) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber")
             ' A missing, NULL or non-positive setting falls back to currency 1.
             If value Is Nothing OrElse IsDBNull(value) OrElse Convert.ToInt32(value, Globalization.CultureInfo.InvariantCulture) <= 0 Then Return 1
@@ -283,7 +283,7 @@ Friend NotInheritable Class SilaAiWebDocumentRunner
         If family <> "journal" AndAlso family <> "receipt" AndAlso family <> "invoice" AndAlso family <> "financialtxn" Then Return ""
         Using connection As New SqlClient.SqlConnection(connectionString)
             connection.Open()
-            Return Convert.ToString(SilaStoreRepository.Scalar(connection, Nothing,
+            Return Convert.ToString(VelratoStoreRepository.Scalar(connection, Nothing,
                 "SELECT TOP(1) EditStamp FROM sila_web.v1_core_" & family & "_stamp(@s,@d)",
                 "@s", sheetId, "@d", documentId), Globalization.CultureInfo.InvariantCulture)
         End Using

@@ -168,7 +168,7 @@ Public NotInheritable Class SilaAssistantGateway
             ' Allows a retry only when all of these hold: this turn is an action whose input is
             ' the retry key, the source turn belongs to the same user and is done, and the
             ' source's stored ActionKeys offered the retry key. Otherwise no row comes back.
-            raw = SilaStoreRepository.Scalar(c, Nothing,
+            raw = VelratoStoreRepository.Scalar(c, Nothing,
                 "SELECT source.Reply FROM sila_web.AssistantTurn currentTurn " &
                 "JOIN sila_web.AssistantTurn source ON source.TurnID=currentTurn.SourceTurnID " &
                 "AND source.UserNo=currentTurn.UserNo " &
@@ -276,7 +276,7 @@ Public NotInheritable Class SilaAssistantGateway
         Try
             Using c = New SqlConnection(connectionString)
                 c.Open()
-                Dim value = SilaStoreRepository.Scalar(c, Nothing,
+                Dim value = VelratoStoreRepository.Scalar(c, Nothing,
                     "SELECT CASE WHEN COL_LENGTH(N'sila_web.AssistantTurn',N'Progress') IS NOT NULL " &
                     "AND COL_LENGTH(N'sila_web.AssistantTurn',N'Context') IS NOT NULL THEN 1 ELSE 0 END")
                 ready = value IsNot Nothing AndAlso Convert.ToInt32(value, CultureInfo.InvariantCulture) = 1
@@ -311,7 +311,7 @@ Public NotInheritable Class SilaAssistantGateway
         Try
             Using c = New SqlConnection(connectionString)
                 c.Open()
-                SilaStoreRepository.Exec(c, Nothing,
+                VelratoStoreRepository.Exec(c, Nothing,
                     "UPDATE sila_web.AssistantTurn SET Progress=@p WHERE TurnID=@id AND State='processing'",
                     "@p", SilaAgentText.Truncate(If(text, ""), 120), "@id", turnId)
             End Using
@@ -326,7 +326,7 @@ Public NotInheritable Class SilaAssistantGateway
         Try
             Using c = New SqlConnection(connectionString)
                 c.Open()
-                SilaStoreRepository.Exec(c, Nothing,
+                VelratoStoreRepository.Exec(c, Nothing,
                     "UPDATE sila_web.AssistantTurn SET PartialText=@p WHERE TurnID=@id AND State='processing'",
                     "@p", If(Not String.IsNullOrEmpty(text), CObj(SilaAgentText.Truncate(text, MaxReplyChars)), DBNull.Value),
                     "@id", turnId)
@@ -344,7 +344,7 @@ Public NotInheritable Class SilaAssistantGateway
         Try
             Using c = New SqlConnection(connectionString)
                 c.Open()
-                Dim raw = SilaStoreRepository.Scalar(c, Nothing,
+                Dim raw = VelratoStoreRepository.Scalar(c, Nothing,
                     "SELECT Reply FROM sila_web.AssistantTurn WHERE TurnID=@s AND UserNo=@u",
                     "@s", sourceTurnId, "@u", CLng(userNo))
                 If raw Is Nothing OrElse IsDBNull(raw) Then Return ""
@@ -502,7 +502,7 @@ Public NotInheritable Class SilaAssistantGateway
         Try
             Using c = New SqlConnection(connectionString)
                 c.Open()
-                Dim value = SilaStoreRepository.Scalar(c, Nothing,
+                Dim value = VelratoStoreRepository.Scalar(c, Nothing,
                     "SELECT t.SessionID FROM sila_web.AssistantTurn t " &
                     "JOIN sila_web.Session s ON s.SessionID=t.SessionID AND s.UserNo=t.UserNo " &
                     "WHERE t.TurnID=@t AND t.UserNo=@u AND s.RevokedUtc IS NULL AND s.ExpiresUtc>SYSUTCDATETIME()",
@@ -527,13 +527,13 @@ Public NotInheritable Class SilaAssistantGateway
         Try
             Using c = New SqlConnection(connectionString)
                 c.Open()
-                SilaStoreRepository.Exec(c, Nothing,
+                VelratoStoreRepository.Exec(c, Nothing,
                     "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s", "@s", session)
                 Try
                     Return work(c)
                 Finally
                     Try
-                        SilaStoreRepository.Exec(c, Nothing,
+                        VelratoStoreRepository.Exec(c, Nothing,
                             "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=NULL")
                     Catch ex As Exception
                     End Try
@@ -555,7 +555,7 @@ Public NotInheritable Class SilaAssistantGateway
                 ' not. A reversed range is refused on the next line.
                 If (request.ToDate - request.FromDate).TotalDays > 366 Then Return "range"
                 If request.AccountId <= 0 OrElse Date.Compare(request.ToDate, request.FromDate) < 0 Then Return "range"
-                Dim visible = SilaStoreRepository.Scalar(c, Nothing,
+                Dim visible = VelratoStoreRepository.Scalar(c, Nothing,
                     "SELECT COUNT(*) FROM sila_web.v1_ctx() c WHERE EXISTS(SELECT 1 FROM sila_web.v1_user_capabilities k " &
                     "WHERE k.CapabilityKey=N'accounting.accountmovement' AND k.Allowed=1) " &
                     "AND EXISTS(SELECT 1 FROM dbo.TblTree WHERE TreeID=@a AND ISNULL(Del,0)=0)",
@@ -568,13 +568,13 @@ Public NotInheritable Class SilaAssistantGateway
                 Dim view = If(request.Kind = "journal", "sila_web.v1_journals",
                               If(request.Kind = "financialtxn", "sila_web.v1_financialtxns", "sila_web.v1_count_sessions"))
                 Dim idColumn = If(request.Kind = "count", "SessionID", "DocumentID")
-                Dim found = SilaStoreRepository.Scalar(c, Nothing,
+                Dim found = VelratoStoreRepository.Scalar(c, Nothing,
                     "SELECT CASE WHEN EXISTS(SELECT 1 FROM " & view & " WHERE SheetID=@s AND " & idColumn & "=@d) THEN 1 ELSE 0 END",
                     "@s", request.SheetId, "@d", request.DocumentId)
                 Return If(found IsNot Nothing AndAlso Convert.ToInt32(found, CultureInfo.InvariantCulture) = 1, "", "not_visible")
             Case "invoice", "receipt"
                 Dim documentView = If(request.Kind = "invoice", "sila_web.v1_invoices", "sila_web.v1_receipts")
-                Dim exists = SilaStoreRepository.Scalar(c, Nothing,
+                Dim exists = VelratoStoreRepository.Scalar(c, Nothing,
                     "SELECT CASE WHEN EXISTS(SELECT 1 FROM " & documentView & " WHERE SheetID=@s AND DocumentID=@d) THEN 1 ELSE 0 END",
                     "@s", request.SheetId, "@d", request.DocumentId)
                 Return If(exists IsNot Nothing AndAlso Convert.ToInt32(exists, CultureInfo.InvariantCulture) = 1, "", "not_visible")
@@ -771,7 +771,7 @@ Public NotInheritable Class SilaAssistantGateway
             If Not (Regex.IsMatch(reportKey, "^[a-z0-9_]{1,40}$") AndAlso
                     WithWebSession(Of Boolean)(connectionString, session,
                         Function(c As SqlConnection)
-                            Dim found = SilaStoreRepository.Scalar(c, Nothing,
+                            Dim found = VelratoStoreRepository.Scalar(c, Nothing,
                                 "SELECT CASE WHEN EXISTS(SELECT 1 FROM sila_web.v1_report_catalog WHERE ReportKey=@k) THEN 1 ELSE 0 END",
                                 "@k", reportKey)
                             Return found IsNot Nothing AndAlso Convert.ToInt32(found, CultureInfo.InvariantCulture) = 1

@@ -223,9 +223,9 @@ Friend NotInheritable Class SilaDocumentClassificationSchema
     Friend Shared Sub ReapplyAfterWebUpgrade(connection As SqlConnection, transaction As SqlTransaction)
         ' Only databases that already carry the marker or have protection enabled are reinstalled,
         ' so untouched databases stay untouched.
-        Dim hasMark = Convert.ToInt32(SilaStoreRepository.Scalar(connection, transaction,
+        Dim hasMark = Convert.ToInt32(VelratoStoreRepository.Scalar(connection, transaction,
             "SELECT COUNT(*) FROM sys.extended_properties WHERE class=0 AND name=@name", "@name", Marker)) > 0
-        Dim engaged = Convert.ToInt32(SilaStoreRepository.Scalar(connection, transaction,
+        Dim engaged = Convert.ToInt32(VelratoStoreRepository.Scalar(connection, transaction,
             "SELECT COUNT(*) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 AND DocumentClassificationEnabled=1")) > 0
         If hasMark OrElse engaged Then Apply(connection, transaction, force:=True)
     End Sub
@@ -260,7 +260,7 @@ Friend NotInheritable Class SilaDocumentClassificationSchema
         ' Table names come only from this fixed list before being joined into the SQL text. EXEC
         ' defers compilation until the columns are confirmed.
         For Each tableName In {"TblPayrollRun", "TblFixedAssetMovement", "TblFixedAssetDepRun"}
-            SilaStoreRepository.Exec(connection, transaction,
+            VelratoStoreRepository.Exec(connection, transaction,
                 "IF OBJECT_ID(N'dbo." & tableName & "',N'U') IS NOT NULL AND " &
                 "COL_LENGTH(N'dbo." & tableName & "',N'DocumentClassification') IS NOT NULL AND " &
                 "COL_LENGTH(N'dbo." & tableName & "',N'QaidID') IS NOT NULL AND " &
@@ -279,20 +279,20 @@ Friend NotInheritable Class SilaDocumentClassificationSchema
     ''' as a retry.
     ''' </summary>
     Private Shared Sub Apply(connection As SqlConnection, transaction As SqlTransaction, force As Boolean)
-        SilaStoreRepository.Exec(connection, transaction,
+        VelratoStoreRepository.Exec(connection, transaction,
             "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource=N'SilaWeb:Schema',@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=15000; " &
             "IF @r<0 THROW 51000,N'SILA_CLASSIFICATION_SCHEMA_BUSY',1; " &
             "EXEC @r=sys.sp_getapplock @Resource=N'Sila:DocumentClassification:Schema',@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=15000; " &
             "IF @r<0 THROW 51000,N'SILA_CLASSIFICATION_SCHEMA_BUSY',1;")
 
         Dim scripts As New List(Of String)(NativeScripts)
-        Dim hasWeb = Convert.ToInt32(SilaStoreRepository.Scalar(connection, transaction,
+        Dim hasWeb = Convert.ToInt32(VelratoStoreRepository.Scalar(connection, transaction,
             "SELECT CASE WHEN OBJECT_ID(N'sila_web.Settings',N'U') IS NULL THEN 0 ELSE 1 END")) = 1
         ' Unless forced, web scripts are added only when sila_web.Settings exists and its stored
         ' contract matches the current web schema hash.
         If hasWeb AndAlso Not force Then
             hasWeb = String.Equals(
-                Convert.ToString(SilaStoreRepository.Scalar(connection, transaction,
+                Convert.ToString(VelratoStoreRepository.Scalar(connection, transaction,
                     "SELECT CONVERT(nvarchar(128),value) FROM sys.extended_properties WHERE class=3 AND major_id=SCHEMA_ID(N'sila_web') AND name=@n",
                     "@n", "SilaWebContractSha256")),
                 SilaWebRepository.ScriptHash(SilaWebRepository.SchemaScript()), StringComparison.Ordinal)
@@ -320,7 +320,7 @@ Friend NotInheritable Class SilaDocumentClassificationSchema
         ' hash when web scripts are included. Editing, reordering, adding or removing a script
         ' changes it and triggers a reinstall.
         Dim contract = SilaWebRepository.ScriptHash(combined.ToString())
-        Dim installed = Convert.ToString(SilaStoreRepository.Scalar(connection, transaction,
+        Dim installed = Convert.ToString(VelratoStoreRepository.Scalar(connection, transaction,
             "SELECT CONVERT(nvarchar(128),value) FROM sys.extended_properties WHERE class=0 AND name=@name",
             "@name", Marker))
         ' All scripts are read and split before this check, so a missing resource throws even when
@@ -330,12 +330,12 @@ Friend NotInheritable Class SilaDocumentClassificationSchema
         ' Batches run in script-list order, so a later script can rely on objects created by an
         ' earlier one.
         For Each statement In batches
-            SilaStoreRepository.Exec(connection, transaction, statement)
+            VelratoStoreRepository.Exec(connection, transaction, statement)
         Next
         If hasWeb Then SilaWebBranchScopeSchema.ApplyAfterWebUpgrade(connection, transaction)
         ' The marker is written last in the same transaction. If any batch fails, the old marker
         ' stays and the next call runs all scripts again.
-        SilaStoreRepository.Exec(connection, transaction,
+        VelratoStoreRepository.Exec(connection, transaction,
             "IF EXISTS(SELECT 1 FROM sys.extended_properties WHERE class=0 AND name=@name) " &
             "EXEC sys.sp_updateextendedproperty @name=@name,@value=@value; " &
             "ELSE EXEC sys.sp_addextendedproperty @name=@name,@value=@value;",

@@ -213,7 +213,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
     Private Shared Function ReadSheetFormType(connectionString As String, sheetId As Integer) As Long
         Using db As New SqlClient.SqlConnection(connectionString)
             db.Open()
-            Dim t = SilaStoreRepository.Table(db, Nothing, "SELECT TOP(1) ISNULL(DocumentType,0) AS FormType FROM dbo.TblSheet WHERE SheetID=@s", "@s", sheetId)
+            Dim t = VelratoStoreRepository.Table(db, Nothing, "SELECT TOP(1) ISNULL(DocumentType,0) AS FormType FROM dbo.TblSheet WHERE SheetID=@s", "@s", sheetId)
             ' Anything other than exactly one sheet row gives form type 0, which skips the
             ' system print.
             If t.Rows.Count <> 1 Then Return 0
@@ -224,7 +224,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
     Private Shared Function LoadSystemPrintUser(connectionString As String, userNo As Long) As SilaWebPrints.PrintUser
         Using db As New SqlClient.SqlConnection(connectionString)
             db.Open()
-            Dim t = SilaStoreRepository.Table(db, Nothing, "SELECT g.*,u.UserName AS PrintUserName,ISNULL(u.UserSingPath,N'') AS PrintUserSingPath,ISNULL(u.GroupNo,0) AS PrintUserGroupNo FROM dbo.TblUser u LEFT JOIN dbo.TblSecurity g ON g.GroupNo=u.GroupNo WHERE u.UserNo=@u", "@u", userNo)
+            Dim t = VelratoStoreRepository.Table(db, Nothing, "SELECT g.*,u.UserName AS PrintUserName,ISNULL(u.UserSingPath,N'') AS PrintUserSingPath,ISNULL(u.GroupNo,0) AS PrintUserGroupNo FROM dbo.TblUser u LEFT JOIN dbo.TblSecurity g ON g.GroupNo=u.GroupNo WHERE u.UserNo=@u", "@u", userNo)
             ' The user must match exactly one row. The LEFT JOIN keeps the user even when the
             ' group has no security row.
             If t.Rows.Count <> 1 Then Return Nothing
@@ -236,13 +236,13 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
             ' Prefers the settings row for the user's group and falls back to the group-0 row.
             ' With group 0, only the group-0 row can match. No row at all means no system
             ' print.
-            Dim prog = SilaStoreRepository.Table(db, Nothing, "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0) IN(@g,0) ORDER BY CASE WHEN ISNULL(ProgGroupNo,0)=@g AND @g<>0 THEN 0 ELSE 1 END", "@g", gn)
+            Dim prog = VelratoStoreRepository.Table(db, Nothing, "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0) IN(@g,0) ORDER BY CASE WHEN ISNULL(ProgGroupNo,0)=@g AND @g<>0 THEN 0 ELSE 1 END", "@g", gn)
             If prog.Rows.Count = 0 Then Return Nothing
             user.Prog = prog.Rows(0)
             ' The system currency always comes from the group-0 settings row, with CurrID
             ' defaulting to 1 when it is null. If that row is missing, SysCurrID and
             ' SysCurrName keep their defaults.
-            Dim cur = SilaStoreRepository.Table(db, Nothing, "SELECT TOP(1) ISNULL(ps.CurrID,1) CurrID,ISNULL(cu.CurrName,N'') CurrName FROM dbo.TblProgSetting ps LEFT JOIN dbo.TblCurrency cu ON cu.CurrID=ps.CurrID WHERE ISNULL(ps.ProgGroupNo,0)=0")
+            Dim cur = VelratoStoreRepository.Table(db, Nothing, "SELECT TOP(1) ISNULL(ps.CurrID,1) CurrID,ISNULL(cu.CurrName,N'') CurrName FROM dbo.TblProgSetting ps LEFT JOIN dbo.TblCurrency cu ON cu.CurrID=ps.CurrID WHERE ISNULL(ps.ProgGroupNo,0)=0")
             If cur.Rows.Count = 1 Then user.SysCurrID = Convert.ToInt64(SilaWebPrints.Num(cur.Rows(0), "CurrID")) : user.SysCurrName = SilaWebPrints.Txt(cur.Rows(0), "CurrName")
             Return user
         End Using

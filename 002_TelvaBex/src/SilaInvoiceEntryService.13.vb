@@ -8,7 +8,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' </summary>
     Friend Shared Function ApproveWebInvoice(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, sheetId As Integer, fatoraId As Integer, actor As Integer) As VelratoInvoiceEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
-        SilaStoreRepository.DemandWritable(c, tx)
+        VelratoStoreRepository.DemandWritable(c, tx)
         ' UPDLOCK with HOLDLOCK keeps the header locked until the transaction ends. This stops
         ' two approvals from both passing the DocumentWait check.
         Dim header = ExecuteDataTable(c, tx, "SELECT DocumentNo,ISNULL(DocumentWait,0) DocumentWait,ISNULL(Del,0) Del,ISNULL(QaidID,0) QaidID,ISNULL(TreeID,0) TreeID,ISNULL(TreeID_Khazena,0) TreeID_Khazena FROM TblFatora WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@f AND DocumentType=@s", New SqlClient.SqlParameter("@f", fatoraId), New SqlClient.SqlParameter("@s", sheetId))
@@ -53,7 +53,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         ElseIf toStoreId <> 0 Then
             Throw New InvalidOperationException("WEB_INVALID_ENVELOPE")
         End If
-        SilaStoreRepository.DemandWritable(c, tx)
+        VelratoStoreRepository.DemandWritable(c, tx)
         ' The sheet must be live and its DocumentType must match the draft kind. The row stays
         ' locked until the transaction ends.
         Dim sheet = ExecuteDataTable(c, tx, "SELECT * FROM TblSheet WITH(UPDLOCK,HOLDLOCK) WHERE SheetID=@s AND DocumentType=@type AND ISNULL(Del,0)=0", New SqlClient.SqlParameter("@s", draft.SheetId), New SqlClient.SqlParameter("@type", draft.MainFormType))
@@ -157,7 +157,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     ''' </summary>
     Friend Shared Function ReplaceWebStockDocument(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, sheetId As Integer, fatoraId As Integer, draft As VelratoInvoiceEntryDraft, actor As Integer, toStoreId As Integer, approve As Boolean, approverCashBoxId As Integer, Optional headerExtras As IDictionary(Of String, Object) = Nothing, Optional nativeIds As IList(Of Long) = Nothing, Optional expenses As WebInvoiceExpenses = Nothing, Optional inTransit As Boolean = False) As VelratoInvoiceEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
-        SilaStoreRepository.DemandWritable(c, tx)
+        VelratoStoreRepository.DemandWritable(c, tx)
         If draft Is Nothing OrElse draft.Items Is Nothing OrElse draft.Items.Count = 0 Then Throw New InvalidOperationException("WEB_LINES_REQUIRED")
         If draft.SheetId <> sheetId Then Throw New InvalidOperationException("WEB_SHEET_NOT_ALLOWED")
         Select Case draft.MainFormType

@@ -102,7 +102,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
 
     Friend Shared Sub DeleteWebLegacyDocument(c As SqlConnection, tx As SqlTransaction, sheetId As Integer, fatoraId As Integer, actor As Integer, qaidId As Integer, waiting As Boolean, skipBalances As Boolean)
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
-        SilaStoreRepository.DemandWritable(c, tx)
+        VelratoStoreRepository.DemandWritable(c, tx)
         ' Item/store pairs are captured before the header is soft-deleted so their stock can be
         ' refreshed afterwards. Lines themselves stay in place.
         Dim stockRows = ExecuteDataTable(c, tx, "SELECT DISTINCT ItemID,StoreID FROM TblFatoraHaraka WHERE FatoraID=@f AND DocumentType=@s", New SqlParameter("@f", fatoraId), New SqlParameter("@s", sheetId))
@@ -130,7 +130,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
         ' The posting lock is taken before any header row lock. Posting paths may rely on the same
         ' order.
-        SilaStoreRepository.DemandWritable(c, tx) : SilaInventoryAtomicOperations.AcquireInvoicePostingLock(c, tx)
+        VelratoStoreRepository.DemandWritable(c, tx) : SilaInventoryAtomicOperations.AcquireInvoicePostingLock(c, tx)
         Dim header = ExecuteDataTable(c, tx, "SELECT ISNULL(QaidID,0) QaidID FROM TblFatora WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@f AND DocumentType=@s AND ISNULL(Del,0)=0", New SqlParameter("@f", fatoraId), New SqlParameter("@s", sheetId))
         If header.Rows.Count <> 1 Then Throw New InvalidOperationException("WEB_DOCUMENT_NOT_FOUND")
         Dim qaidId = ReadInt(header.Rows(0), "QaidID")
@@ -168,7 +168,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
 
     Friend Shared Function ApproveWebStockDocument(c As SqlConnection, tx As SqlTransaction, sheetId As Integer, fatoraId As Integer, actor As Integer, approverCashBoxId As Integer) As VelratoInvoiceEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
-        SilaStoreRepository.DemandWritable(c, tx)
+        VelratoStoreRepository.DemandWritable(c, tx)
         Dim rows = ExecuteDataTable(c, tx, "SELECT f.DocumentNo,ISNULL(f.DocumentWait,0) DocumentWait,ISNULL(f.Del,0) Del,ISNULL(f.QaidID,0) QaidID,ISNULL(f.TreeID,0) TreeID,ISNULL(f.TreeID_Khazena,0) TreeID_Khazena,s.DocumentType FormType FROM TblFatora f WITH(UPDLOCK,HOLDLOCK) JOIN TblSheet s ON s.SheetID=f.DocumentType WHERE f.FatoraID=@f AND f.DocumentType=@s", New SqlParameter("@f", fatoraId), New SqlParameter("@s", sheetId))
         If rows.Rows.Count <> 1 OrElse ReadInt(rows.Rows(0), "Del") <> 0 Then Throw New InvalidOperationException("WEB_DOCUMENT_NOT_FOUND")
         ' Only waiting documents can be approved. Deleted ones are reported as not found.

@@ -12,7 +12,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
                                           Optional replay As SilaReceiptReplayFields = Nothing) As VelratoReceiptEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
         ' Writability is checked before any lock or row is taken.
-        SilaStoreRepository.DemandWritable(c, tx)
+        VelratoStoreRepository.DemandWritable(c, tx)
         Dim tableName = SafeSqlTableName(draft.SheetTblNoName)
         If Not IsSafeReceiptNoTable(tableName) Then Throw New InvalidOperationException("WEB_NUMBER_TABLE_INVALID")
         ' A voucher whose debit and credit share both account and effective cost center is
@@ -96,7 +96,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         If replay IsNot Nothing AndAlso replay.DriverReservationId > 0 AndAlso replay.DriverReservationSheetId > 0 Then
             ' This points the driver reservation voucher, found by its own id and sheet, back to
             ' the newly saved receipt.
-            SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET EsalSarfWelvezoDriver=@p,EsalSarfTypeWelvezoDriver=@ps WHERE EsalID=@e AND DocumentType=@s", "@p", result.EsalID, "@ps", draft.SheetId, "@e", replay.DriverReservationId, "@s", replay.DriverReservationSheetId)
+            VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET EsalSarfWelvezoDriver=@p,EsalSarfTypeWelvezoDriver=@ps WHERE EsalID=@e AND DocumentType=@s", "@p", result.EsalID, "@ps", draft.SheetId, "@e", replay.DriverReservationId, "@s", replay.DriverReservationSheetId)
         End If
         SilaInventoryAtomicOperations.RefreshJournal(result.QaidID, c, tx)
         Return result
@@ -123,7 +123,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     ''' clears them. TreeName_da is kept when no name is given.
     ''' </summary>
     Private Shared Sub WriteReplayHeader(c As SqlConnection, tx As SqlTransaction, esalId As Integer, sheetId As Integer, qaidId As Integer, replay As SilaReceiptReplayFields)
-        If replay.CreditAccountName IsNot Nothing Then SilaStoreRepository.Exec(c, tx, "IF COL_LENGTH(N'dbo.TblEsal',N'TreeName_da') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo.TblEsal SET TreeName_da=@n WHERE EsalID=@e AND DocumentType=@s',N'@n nvarchar(400),@e int,@s int',@n=@n,@e=@e,@s=@s", "@n", replay.CreditAccountName, "@e", esalId, "@s", sheetId)
+        If replay.CreditAccountName IsNot Nothing Then VelratoStoreRepository.Exec(c, tx, "IF COL_LENGTH(N'dbo.TblEsal',N'TreeName_da') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo.TblEsal SET TreeName_da=@n WHERE EsalID=@e AND DocumentType=@s',N'@n nvarchar(400),@e int,@s int',@n=@n,@e=@e,@s=@s", "@n", replay.CreditAccountName, "@e", esalId, "@s", sheetId)
         Dim d As Object = If(replay.ReminderDate.HasValue, CType(replay.ReminderDate.Value.Date, Object), DBNull.Value)
         Dim t As Object = If(replay.ReminderTime.HasValue, CType(replay.ReminderTime.Value, Object), DBNull.Value)
         Dim n As Object = If(replay.ReminderNote Is Nothing, CType(DBNull.Value, Object), replay.ReminderNote)
@@ -136,7 +136,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
                 Dim parts = column.Split("|"c)
                 Dim value As Object = If(parts(0) = "ReminderDate", d, If(parts(0) = "ReminderTime", t, n))
                 ' @s is always passed even though the TblQaidNo condition does not use it.
-                SilaStoreRepository.Exec(c, tx, "IF COL_LENGTH(N'dbo." & target(0) & "',N'" & parts(0) & "') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo." & target(0) & " SET " & parts(0) & "=@v WHERE " & target(1) & "',N'@v " & parts(1) & ",@k bigint,@s int',@v=@v,@k=@k,@s=@s", "@v", value, "@k", key, "@s", sheetId)
+                VelratoStoreRepository.Exec(c, tx, "IF COL_LENGTH(N'dbo." & target(0) & "',N'" & parts(0) & "') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo." & target(0) & " SET " & parts(0) & "=@v WHERE " & target(1) & "',N'@v " & parts(1) & ",@k bigint,@s int',@v=@v,@k=@k,@s=@s", "@v", value, "@k", key, "@s", sheetId)
             Next
         Next
     End Sub
@@ -144,13 +144,13 @@ Partial Public NotInheritable Class SilaReceiptEntryService
     Friend Shared Sub WriteReceiptInvoiceLinks(c As SqlConnection, tx As SqlTransaction, esalId As Integer, sheetId As Integer, invoiceSheetId As Long, invoiceId As Long, expenseInvoiceId As Long, links As List(Of KeyValuePair(Of Long, Long)))
         ' Each CASE keeps the stored value when its argument is zero or less, so this call never
         ' clears an existing invoice link.
-        If invoiceId > 0 OrElse expenseInvoiceId > 0 Then SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET FatoraType=CASE WHEN @t>0 THEN @t ELSE FatoraType END,FatoraID=CASE WHEN @f>0 THEN @f ELSE FatoraID END,FatoraMasrofID=CASE WHEN @m>0 THEN @m ELSE FatoraMasrofID END WHERE EsalID=@e AND DocumentType=@s", "@t", invoiceSheetId, "@f", invoiceId, "@m", expenseInvoiceId, "@e", esalId, "@s", sheetId)
+        If invoiceId > 0 OrElse expenseInvoiceId > 0 Then VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET FatoraType=CASE WHEN @t>0 THEN @t ELSE FatoraType END,FatoraID=CASE WHEN @f>0 THEN @f ELSE FatoraID END,FatoraMasrofID=CASE WHEN @m>0 THEN @m ELSE FatoraMasrofID END WHERE EsalID=@e AND DocumentType=@s", "@t", invoiceSheetId, "@f", invoiceId, "@m", expenseInvoiceId, "@e", esalId, "@s", sheetId)
         If links IsNot Nothing Then
             For Each l In links
                 ' Delete then insert keeps one row per voucher/invoice pair, even when the list
                 ' repeats a pair. Key is the invoice sheet id and Value the invoice id. Nothing is
                 ' written when the table is absent.
-                If l.Key > 0 AndAlso l.Value > 0 Then SilaStoreRepository.Exec(c, tx, "IF OBJECT_ID(N'dbo.TblEsalAndFatora',N'U') IS NOT NULL BEGIN DELETE FROM dbo.TblEsalAndFatora WHERE EsalID=@e AND EsalDocumentType=@s AND FatoraID=@f AND FatoraDocumentType=@t; INSERT dbo.TblEsalAndFatora(EsalID,EsalDocumentType,FatoraID,FatoraDocumentType) VALUES(@e,@s,@f,@t); END", "@e", esalId, "@s", sheetId, "@f", l.Value, "@t", l.Key)
+                If l.Key > 0 AndAlso l.Value > 0 Then VelratoStoreRepository.Exec(c, tx, "IF OBJECT_ID(N'dbo.TblEsalAndFatora',N'U') IS NOT NULL BEGIN DELETE FROM dbo.TblEsalAndFatora WHERE EsalID=@e AND EsalDocumentType=@s AND FatoraID=@f AND FatoraDocumentType=@t; INSERT dbo.TblEsalAndFatora(EsalID,EsalDocumentType,FatoraID,FatoraDocumentType) VALUES(@e,@s,@f,@t); END", "@e", esalId, "@s", sheetId, "@f", l.Value, "@t", l.Key)
             Next
             ' The settlement refresh runs whenever the list has entries, even if every pair was
             ' skipped.
@@ -210,16 +210,16 @@ Partial Public NotInheritable Class SilaReceiptEntryService
                                                             Optional report As List(Of SilaReceiptCurrencySettlement) = Nothing) As Boolean
         If qaidId = 0 OrElse treeId = 0 OrElse currId = 0 OrElse currId = baseCurrencyId Then Return False
         ' Only accounts whose TreeType is the budget type are revalued.
-        If Convert.ToDecimal(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) AS TreeCount FROM TblTree WHERE TreeID=@t AND TreeType=N'ميزانية'", "@t", treeId), CultureInfo.InvariantCulture) = 0D Then Return False
+        If Convert.ToDecimal(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) AS TreeCount FROM TblTree WHERE TreeID=@t AND TreeType=N'ميزانية'", "@t", treeId), CultureInfo.InvariantCulture) = 0D Then Return False
 
-        Dim tableStatic = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(TreeID_CurrencyKhasara,0) Loss,ISNULL(TreeID_CurrencyRebah,0) Profit FROM TblTreeStatic ORDER BY IDNumber")
+        Dim tableStatic = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(TreeID_CurrencyKhasara,0) Loss,ISNULL(TreeID_CurrencyRebah,0) Profit FROM TblTreeStatic ORDER BY IDNumber")
         ' Missing loss or profit account setup rejects the request against currency_id.
         If tableStatic.Rows.Count = 0 Then Throw New SilaWebRejection("WEB_CURRENCY_SETUP", "currency_id")
         Dim treeIDKhasara = Convert.ToInt64(tableStatic.Rows(0)("Loss"), CultureInfo.InvariantCulture)
         Dim treeIDRebah = Convert.ToInt64(tableStatic.Rows(0)("Profit"), CultureInfo.InvariantCulture)
         If treeIDKhasara = 0 OrElse treeIDRebah = 0 Then Throw New SilaWebRejection("WEB_CURRENCY_SETUP", "currency_id")
         ' A zero rate falls back to the currency table, then to 1.
-        If currSarf = 0D Then currSarf = CurrencyDecimal(SilaStoreRepository.Scalar(c, tx, "SELECT CurrSarf FROM TblCurrency WHERE CurrID=@c", "@c", currId))
+        If currSarf = 0D Then currSarf = CurrencyDecimal(VelratoStoreRepository.Scalar(c, tx, "SELECT CurrSarf FROM TblCurrency WHERE CurrID=@c", "@c", currId))
         If currSarf = 0D Then currSarf = 1D
 
         ' Commas and apostrophes become spaces. The suffix is always appended, so an empty note
@@ -229,7 +229,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         note &= " - تسوية فرق عملة"
 
         ' Balances are grouped per cost center and skip waiting and deleted lines.
-        Dim accountBalance = SilaStoreRepository.Table(c, tx, "SELECT ISNULL(TreeCostID,0) AS TreeCostID, SUM(Currma-Currda) AS TreeCurrMelsavel, SUM(ma-da) AS TreeBaseMelsavel FROM TblQaid a WHERE TreeID=@t AND CurrID=@c AND a.DocumentWait<>1 AND a.Del<>1 GROUP BY ISNULL(TreeCostID,0)", "@t", treeId, "@c", currId)
+        Dim accountBalance = VelratoStoreRepository.Table(c, tx, "SELECT ISNULL(TreeCostID,0) AS TreeCostID, SUM(Currma-Currda) AS TreeCurrMelsavel, SUM(ma-da) AS TreeBaseMelsavel FROM TblQaid a WHERE TreeID=@t AND CurrID=@c AND a.DocumentWait<>1 AND a.Del<>1 GROUP BY ISNULL(TreeCostID,0)", "@t", treeId, "@c", currId)
         Dim accountAdded = False
         For Each balanceRow As DataRow In accountBalance.Rows
             Dim treeCostId = Convert.ToInt64(CurrencyDecimal(balanceRow("TreeCostID")))
@@ -289,7 +289,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
                                              esalId As Integer, draft As VelratoReceiptEntryDraft,
                                              userId As Integer, replay As SilaReceiptReplayFields) As VelratoReceiptEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
-        SilaStoreRepository.DemandWritable(c, tx)
+        VelratoStoreRepository.DemandWritable(c, tx)
         ' Replace has no desktop lane, so same-side vouchers are always rejected.
         If draft.DebitAccountId <= 0 OrElse draft.CreditAccountId <= 0 OrElse SameSide(draft) Then Throw New InvalidOperationException("WEB_ACCOUNT_UNAVAILABLE")
         Dim debitCost = If(draft.DebitCostCenterId, draft.CostCenterId)
@@ -300,13 +300,13 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         If transAmount <= 0D OrElse discAmount < 0D Then Throw New InvalidOperationException("WEB_AMOUNT_REQUIRED")
         ' UPDLOCK and HOLDLOCK keep this row locked until the transaction ends, so concurrent
         ' replaces of the same voucher run one after the other. Deleted vouchers count as missing.
-        Dim existing = SilaStoreRepository.Table(c, tx, "SELECT DocumentNo,ISNULL(QaidID,0) QaidID FROM dbo.TblEsal WITH(UPDLOCK,HOLDLOCK) WHERE EsalID=@e AND DocumentType=@s AND ISNULL(Del,0)=0", "@e", esalId, "@s", draft.SheetId)
+        Dim existing = VelratoStoreRepository.Table(c, tx, "SELECT DocumentNo,ISNULL(QaidID,0) QaidID FROM dbo.TblEsal WITH(UPDLOCK,HOLDLOCK) WHERE EsalID=@e AND DocumentType=@s AND ISNULL(Del,0)=0", "@e", esalId, "@s", draft.SheetId)
         If existing.Rows.Count <> 1 Then Throw New InvalidOperationException("WEB_DOCUMENT_CHANGED")
         Dim qaidId = Convert.ToInt32(existing.Rows(0)("QaidID"), CultureInfo.InvariantCulture)
         If qaidId <= 0 Then Throw New InvalidOperationException("WEB_POSTING_CONTEXT")
         ' The accounts are read before the lines are deleted, so an account dropped by the edit
         ' still gets its balance refreshed.
-        Dim touched = SilaStoreRepository.Table(c, tx, "SELECT DISTINCT TreeID FROM dbo.TblQaid WHERE QaidID=@q AND TreeID>0", "@q", qaidId)
+        Dim touched = VelratoStoreRepository.Table(c, tx, "SELECT DISTINCT TreeID FROM dbo.TblQaid WHERE QaidID=@q AND TreeID>0", "@q", qaidId)
         Dim transLocal = Decimal.Round(transAmount * draft.CurrSarf, 3)
         If replay IsNot Nothing AndAlso replay.LocalAmount IsNot Nothing Then transLocal = Decimal.Round(replay.LocalAmount.Value, 3)
         Dim discLocal = Decimal.Round(discAmount * draft.CurrSarf, 3)
@@ -314,7 +314,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Dim now = DateTime.Now
         Dim affected As Integer
         ' Document number and date are not changed, and any delete stamps are cleared.
-        Using cmd = SilaStoreRepository.Cmd(c, tx, "UPDATE dbo.TblEsal SET TreeID_ma=@ma,TreeID_da=@da,TreeCostID=@cc,TreeCostID_ma=@ccma,TreeCostID_da=@ccda,CurrID=@cur,CurrSarf=@rate,CurrEsalAlQema=@amt,CurrEsalAlkhasm=@dis,EsalAlQema=@lamt,EsalAlkhasm=@ldis,EsalNote=@note,EditUser=@u,EditDate=@date,EditTime=@time,DeleteUser=NULL,DeleteDate=NULL,DeleteTime=NULL WHERE EsalID=@e AND DocumentType=@s AND ISNULL(Del,0)=0",
+        Using cmd = VelratoStoreRepository.Cmd(c, tx, "UPDATE dbo.TblEsal SET TreeID_ma=@ma,TreeID_da=@da,TreeCostID=@cc,TreeCostID_ma=@ccma,TreeCostID_da=@ccda,CurrID=@cur,CurrSarf=@rate,CurrEsalAlQema=@amt,CurrEsalAlkhasm=@dis,EsalAlQema=@lamt,EsalAlkhasm=@ldis,EsalNote=@note,EditUser=@u,EditDate=@date,EditTime=@time,DeleteUser=NULL,DeleteDate=NULL,DeleteTime=NULL WHERE EsalID=@e AND DocumentType=@s AND ISNULL(Del,0)=0",
                 "@ma", draft.DebitAccountId, "@da", draft.CreditAccountId, "@cc", draft.CostCenterId, "@ccma", debitCost, "@ccda", creditCost, "@cur", draft.CurrID, "@rate", draft.CurrSarf,
                 "@amt", transAmount, "@dis", discAmount, "@lamt", transLocal, "@ldis", discLocal, "@note", cleanNote, "@u", userId, "@date", now.Date, "@time", now.ToString("HH:mm:ss", CultureInfo.InvariantCulture), "@e", esalId, "@s", draft.SheetId)
             affected = cmd.ExecuteNonQuery()
@@ -322,10 +322,10 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         ' Any row count other than one means the voucher changed or was deleted between the read
         ' and this update.
         If affected <> 1 Then Throw New InvalidOperationException("WEB_DOCUMENT_CHANGED")
-        SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaidNo SET EditUser=@u,EditDate=@date,EditTime=@time WHERE QaidID=@q", "@u", userId, "@date", now.Date, "@time", now.ToString("HH:mm:ss", CultureInfo.InvariantCulture), "@q", qaidId)
+        VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaidNo SET EditUser=@u,EditDate=@date,EditTime=@time WHERE QaidID=@q", "@u", userId, "@date", now.Date, "@time", now.ToString("HH:mm:ss", CultureInfo.InvariantCulture), "@q", qaidId)
         ' Every line under this QaidID is deleted, including currency-difference pairs written by
         ' ApplyWebReceiptCurrency. Those pairs must be posted again after a replace.
-        SilaStoreRepository.Exec(c, tx, "DELETE FROM dbo.TblQaid WHERE QaidID=@q", "@q", qaidId)
+        VelratoStoreRepository.Exec(c, tx, "DELETE FROM dbo.TblQaid WHERE QaidID=@q", "@q", qaidId)
         InsertQaidRows(c, tx, draft, qaidId, esalId, transAmount, discAmount, transLocal, discLocal, cleanNote)
         If replay IsNot Nothing Then WriteReplayHeader(c, tx, esalId, draft.SheetId, qaidId, replay)
         For Each row As DataRow In touched.Rows

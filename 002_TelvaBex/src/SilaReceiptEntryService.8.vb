@@ -3,20 +3,20 @@ Imports System.Data.SqlClient
 Partial Public NotInheritable Class SilaReceiptEntryService
     Friend Shared Sub DeleteWebReceipt(c As SqlConnection, tx As SqlTransaction, sheetId As Integer, esalId As Integer, userId As Integer)
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
-        SilaStoreRepository.DemandWritable(c, tx)
+        VelratoStoreRepository.DemandWritable(c, tx)
         ' UPDLOCK,HOLDLOCK keeps the row locked until the transaction ends, so a parallel delete
         ' or save waits instead of racing.
-        Dim h = SilaStoreRepository.Table(c, tx, "SELECT ISNULL(QaidID,0) QaidID FROM dbo.TblEsal WITH(UPDLOCK,HOLDLOCK) WHERE EsalID=@e AND DocumentType=@s AND ISNULL(Del,0)<>1", "@e", esalId, "@s", sheetId)
+        Dim h = VelratoStoreRepository.Table(c, tx, "SELECT ISNULL(QaidID,0) QaidID FROM dbo.TblEsal WITH(UPDLOCK,HOLDLOCK) WHERE EsalID=@e AND DocumentType=@s AND ISNULL(Del,0)<>1", "@e", esalId, "@s", sheetId)
         If h.Rows.Count <> 1 Then Throw New InvalidOperationException("WEB_DOCUMENT_NOT_FOUND")
         ' Vouchers with commissions or expenses cannot be deleted from this path.
         If HasCurrencyEsalCharges(c, tx, esalId, sheetId) Then Throw New InvalidOperationException("هذا الإذن فيه عمولات ومصاريف؛ عدّله من برنامج سيلا.")
         Dim qaid = Convert.ToInt64(h.Rows(0)("QaidID"), Globalization.CultureInfo.InvariantCulture)
         Dim now = Date.Now
         ' This is a soft delete, and the read above skips rows already marked.
-        SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET Del=1,DeleteUser=@u,DeleteDate=@date,DeleteTime=@time WHERE EsalID=@e AND DocumentType=@s", "@u", userId, "@date", now.Date, "@time", now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture), "@e", esalId, "@s", sheetId)
+        VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET Del=1,DeleteUser=@u,DeleteDate=@date,DeleteTime=@time WHERE EsalID=@e AND DocumentType=@s", "@u", userId, "@date", now.Date, "@time", now.ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture), "@e", esalId, "@s", sheetId)
         ' QaidID 0 means the voucher has no journal to mark.
         If qaid > 0 Then
-            SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaid SET Del=1 WHERE QaidID=@q; UPDATE dbo.TblQaidNo SET Del=1 WHERE QaidID=@q;", "@q", qaid)
+            VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaid SET Del=1 WHERE QaidID=@q; UPDATE dbo.TblQaidNo SET Del=1 WHERE QaidID=@q;", "@q", qaid)
             SilaInventoryAtomicOperations.RefreshJournal(qaid, c, tx)
         End If
         SilaInvoiceSettlementStatus.RefreshForReceipt(c, tx, esalId, sheetId, True)
@@ -24,10 +24,10 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 
     Friend Shared Function SaveWebCurrencyEsal(c As SqlConnection, tx As SqlTransaction, d As SilaCurrencyEsalDraft, userId As Integer, shift As Long, Optional documentDate As Date? = Nothing, Optional pending As Boolean = False, Optional charges As SilaCurrencyEsalCharges = Nothing) As VelratoReceiptEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
-        SilaStoreRepository.DemandWritable(c, tx)
+        VelratoStoreRepository.DemandWritable(c, tx)
         If d.Kind <> 19 AndAlso d.Kind <> 20 Then Throw New InvalidOperationException("WEB_KIND_NOT_AVAILABLE")
         Dim myTable = SafeSqlTableName(d.NumberTable)
-        If Not myTable.StartsWith("TblCurrencyEsal", StringComparison.OrdinalIgnoreCase) OrElse SilaStoreRepository.Table(c, tx, "SELECT 1 FROM sys.identity_columns WHERE object_id=OBJECT_ID(@t) AND name='EsalID'", "@t", "dbo." & myTable).Rows.Count <> 1 Then Throw New InvalidOperationException("WEB_NUMBER_TABLE_INVALID")
+        If Not myTable.StartsWith("TblCurrencyEsal", StringComparison.OrdinalIgnoreCase) OrElse VelratoStoreRepository.Table(c, tx, "SELECT 1 FROM sys.identity_columns WHERE object_id=OBJECT_ID(@t) AND name='EsalID'", "@t", "dbo." & myTable).Rows.Count <> 1 Then Throw New InvalidOperationException("WEB_NUMBER_TABLE_INVALID")
         If d.DebitAccountId <= 0 OrElse d.CreditAccountId <= 0 Then Throw New InvalidOperationException("WEB_ACCOUNT_UNAVAILABLE")
         ' Both sides must carry the same positive local amount.
         If d.DebitLocal <= 0 OrElse d.DebitLocal <> d.CreditLocal Then Throw New InvalidOperationException("WEB_AMOUNT_REQUIRED")

@@ -9,13 +9,13 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         ' The OfflineRef check keeps the query valid on schemas without that column; there it
         ' returns no rows and the sub exits. UPDLOCK/HOLDLOCK keeps the voucher row locked until
         ' the transaction ends. MomentCost is -1 when the credit currency has no row.
-        Dim e = SilaStoreRepository.Table(c, tx, "IF COL_LENGTH(N'dbo.TblEsal',N'OfflineRef') IS NOT NULL EXEC sys.sp_executesql N'SELECT ISNULL(e.QaidID,0) QaidID,ISNULL(e.TreeID_ma,0) TreeID_ma,ISNULL(e.TreeCostID_ma,0) TreeCostID_ma,ISNULL(e.CurrID_ma,0) CurrID_ma,ISNULL(e.CurrSarf_ma,0) CurrSarf_ma,ISNULL(e.CurrCost_ma,0) CurrCost_ma,ISNULL(e.CurrEsalAlQema_ma,0) CurrEsalAlQema_ma,ISNULL(e.EsalAlQema_ma,0) EsalAlQema_ma,ISNULL(e.TreeID_da,0) TreeID_da,ISNULL(e.TreeCostID_da,0) TreeCostID_da,ISNULL(e.CurrID_da,0) CurrID_da,ISNULL(e.CurrSarf_da,0) CurrSarf_da,ISNULL(e.CurrCost_da,0) CurrCost_da,ISNULL(e.CurrEsalAlQema_da,0) CurrEsalAlQema_da,ISNULL(e.EsalAlQema_da,0) EsalAlQema_da,ISNULL(e.SumCurrCost_da,0) SumCurrCost_da,ISNULL(e.TreeID_Customer,0) TreeID_Customer,ISNULL(e.IsReEnterQema_ma,0) IsReEnterQema_ma,ISNULL(e.EsalNote,N'''') EsalNote,ISNULL((SELECT MAX(ISNULL(cu.CurrCost,0)) FROM dbo.TblCurrency cu WHERE cu.CurrID=e.CurrID_da),-1) MomentCost FROM dbo.TblEsal e WITH(UPDLOCK,HOLDLOCK) WHERE e.EsalID=@e AND e.DocumentType=@s AND ISNULL(e.Del,0)=0 AND ISNULL(e.DocumentWait,0)=1 AND e.OfflineRef IS NOT NULL AND e.EditUser IS NULL',N'@e bigint,@s bigint',@e=@e,@s=@s",
+        Dim e = VelratoStoreRepository.Table(c, tx, "IF COL_LENGTH(N'dbo.TblEsal',N'OfflineRef') IS NOT NULL EXEC sys.sp_executesql N'SELECT ISNULL(e.QaidID,0) QaidID,ISNULL(e.TreeID_ma,0) TreeID_ma,ISNULL(e.TreeCostID_ma,0) TreeCostID_ma,ISNULL(e.CurrID_ma,0) CurrID_ma,ISNULL(e.CurrSarf_ma,0) CurrSarf_ma,ISNULL(e.CurrCost_ma,0) CurrCost_ma,ISNULL(e.CurrEsalAlQema_ma,0) CurrEsalAlQema_ma,ISNULL(e.EsalAlQema_ma,0) EsalAlQema_ma,ISNULL(e.TreeID_da,0) TreeID_da,ISNULL(e.TreeCostID_da,0) TreeCostID_da,ISNULL(e.CurrID_da,0) CurrID_da,ISNULL(e.CurrSarf_da,0) CurrSarf_da,ISNULL(e.CurrCost_da,0) CurrCost_da,ISNULL(e.CurrEsalAlQema_da,0) CurrEsalAlQema_da,ISNULL(e.EsalAlQema_da,0) EsalAlQema_da,ISNULL(e.SumCurrCost_da,0) SumCurrCost_da,ISNULL(e.TreeID_Customer,0) TreeID_Customer,ISNULL(e.IsReEnterQema_ma,0) IsReEnterQema_ma,ISNULL(e.EsalNote,N'''') EsalNote,ISNULL((SELECT MAX(ISNULL(cu.CurrCost,0)) FROM dbo.TblCurrency cu WHERE cu.CurrID=e.CurrID_da),-1) MomentCost FROM dbo.TblEsal e WITH(UPDLOCK,HOLDLOCK) WHERE e.EsalID=@e AND e.DocumentType=@s AND ISNULL(e.Del,0)=0 AND ISNULL(e.DocumentWait,0)=1 AND e.OfflineRef IS NOT NULL AND e.EditUser IS NULL',N'@e bigint,@s bigint',@e=@e,@s=@s",
             "@e", esalId, "@s", sheetId)
         ' Exits without error unless exactly one waiting, undeleted, unedited offline voucher with
         ' a journal matches.
         If e.Rows.Count <> 1 OrElse Convert.ToInt64(e.Rows(0)("QaidID"), System.Globalization.CultureInfo.InvariantCulture) <= 0 Then Exit Sub
 
-        SilaStoreRepository.DemandWritable(c, tx)
+        VelratoStoreRepository.DemandWritable(c, tx)
         Dim qaidId = Convert.ToInt32(e.Rows(0)("QaidID"), System.Globalization.CultureInfo.InvariantCulture)
         Dim r = e.Rows(0)
         Dim creditCurrency = CInt(CurrencyDecimal(r("CurrID_da")))
@@ -36,12 +36,12 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Dim customerId = CInt(CurrencyDecimal(r("TreeID_Customer")))
         Dim croot = CurrencyDecimal(r("EsalAlQema_da"))
         Dim oldLegs As New List(Of Integer)()
-        For Each lq As DataRow In SilaStoreRepository.Table(c, tx, "SELECT IDNumber FROM dbo.TblQaid WHERE QaidID=@q ORDER BY IDNumber", "@q", qaidId).Rows
+        For Each lq As DataRow In VelratoStoreRepository.Table(c, tx, "SELECT IDNumber FROM dbo.TblQaid WHERE QaidID=@q ORDER BY IDNumber", "@q", qaidId).Rows
             oldLegs.Add(Convert.ToInt32(lq("IDNumber"), System.Globalization.CultureInfo.InvariantCulture))
         Next
 
         Dim chargeLegCount = 0
-        Dim chargeRows = SilaStoreRepository.Table(c, tx, "IF OBJECT_ID(N'dbo.TblCurrencyEsalCharge', N'U') IS NULL SELECT CAST(0 AS decimal(18,3)) A, 0 B, 0 C, 0 D, 0 E, CAST(0 AS decimal(18,4)) F WHERE 1=0 ELSE SELECT Amount A,ISNULL(TreeID,0) B,ISNULL(PayTreeID,0) C,ISNULL(LoadOnCost,0) D,ISNULL(CurrID,0) E,ISNULL(CurrSarf,0) F FROM dbo.TblCurrencyEsalCharge WHERE DocumentType=@s AND EsalID=@e ORDER BY SortOrder, ChargeID", "@s", sheetId, "@e", esalId)
+        Dim chargeRows = VelratoStoreRepository.Table(c, tx, "IF OBJECT_ID(N'dbo.TblCurrencyEsalCharge', N'U') IS NULL SELECT CAST(0 AS decimal(18,3)) A, 0 B, 0 C, 0 D, 0 E, CAST(0 AS decimal(18,4)) F WHERE 1=0 ELSE SELECT Amount A,ISNULL(TreeID,0) B,ISNULL(PayTreeID,0) C,ISNULL(LoadOnCost,0) D,ISNULL(CurrID,0) E,ISNULL(CurrSarf,0) F FROM dbo.TblCurrencyEsalCharge WHERE DocumentType=@s AND EsalID=@e ORDER BY SortOrder, ChargeID", "@s", sheetId, "@e", esalId)
         If chargeRows.Rows.Count > 0 Then
             Dim charges As New List(Of SilaCurrencyEsalChargeLine)()
             For Each ch As DataRow In chargeRows.Rows
@@ -71,14 +71,14 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         ' Based on the new cost sum, so the target differs from the current non-charge count by at
         ' most one leg.
         Dim targetLegCount = normalLegCount + If(croot <> sumCost, 1, 0)
-        Dim ids = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(TreeID_CurrencyRebah,0) Rebah,ISNULL(TreeID_CurrencyKhasara,0) Khasara FROM dbo.TblTreeStatic ORDER BY IDNumber")
+        Dim ids = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(TreeID_CurrencyRebah,0) Rebah,ISNULL(TreeID_CurrencyKhasara,0) Khasara FROM dbo.TblTreeStatic ORDER BY IDNumber")
         Dim profit = Convert.ToInt32(If(ids.Rows.Count = 1, CurrencyDecimal(ids.Rows(0)("Rebah")), 0D))
         Dim loss = Convert.ToInt32(If(ids.Rows.Count = 1, CurrencyDecimal(ids.Rows(0)("Khasara")), 0D))
         ' A difference leg cannot be posted without both profit and loss accounts.
         If targetLegCount > normalLegCount AndAlso (profit <= 0 OrElse loss <= 0) Then Throw New InvalidOperationException("حدد حسابي أرباح وخسائر فروق العملة في «إعدادات دليـل الحسابات» قبل اعتماد إذن البيع.")
 
         ' The voucher header is updated before the legs are rebuilt, inside the same transaction.
-        SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET CurrCost_da=@k,SumCurrCost_da=@sum WHERE EsalID=@e AND DocumentType=@s", "@k", rate, "@sum", sumCost, "@e", esalId, "@s", sheetId)
+        VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET CurrCost_da=@k,SumCurrCost_da=@sum WHERE EsalID=@e AND DocumentType=@s", "@k", rate, "@sum", sumCost, "@e", esalId, "@s", sheetId)
         Dim legs As New SilaCurrencyEsalDraft With {
             .Kind = 20, .SheetId = sheetId, .BaseCurrencyId = baseCurrencyId,
             .DebitAccountId = CInt(CurrencyDecimal(r("TreeID_ma"))), .DebitCostCenterId = CInt(CurrencyDecimal(r("TreeCostID_ma"))),
@@ -94,7 +94,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         ' A one-leg shrink means the difference leg is no longer needed, and it is the last
         ' non-charge leg.
         If targetLegCount < legsWithoutCharge.Count Then
-            SilaStoreRepository.Exec(c, tx, "DELETE FROM dbo.TblQaid WHERE QaidID=@q AND IDNumber=@id", "@q", qaidId, "@id", legsWithoutCharge(legsWithoutCharge.Count - 1))
+            VelratoStoreRepository.Exec(c, tx, "DELETE FROM dbo.TblQaid WHERE QaidID=@q AND IDNumber=@id", "@q", qaidId, "@id", legsWithoutCharge(legsWithoutCharge.Count - 1))
         ElseIf targetLegCount > legsWithoutCharge.Count Then
             ' The leg just added has an IDNumber above every old leg. It copies the branch and
             ' project columns from the first old leg, but only those columns this table actually
@@ -102,7 +102,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
             Dim tableColumns = LoadColumns(c, tx, "TblQaid")
             Dim copyColumns = (New String() {"BranchID", "ProjectID", "ProjectItemID"}).Where(Function(n) tableColumns.Contains(n)).ToList()
             If copyColumns.Count > 0 Then
-                SilaStoreRepository.Exec(c, tx, "UPDATE n SET " & String.Join(",", copyColumns.Select(Function(n) "n." & n & "=f." & n)) &
+                VelratoStoreRepository.Exec(c, tx, "UPDATE n SET " & String.Join(",", copyColumns.Select(Function(n) "n." & n & "=f." & n)) &
                     " FROM dbo.TblQaid n JOIN dbo.TblQaid f ON f.IDNumber=@first WHERE n.QaidID=@q AND n.IDNumber>@last",
                     "@first", oldLegs(0), "@q", qaidId, "@last", oldLegs(oldLegs.Count - 1))
             End If
@@ -128,7 +128,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 
     Friend Shared Function ReplaceWebCurrencyEsal(ByVal c As SqlConnection, ByVal tx As SqlTransaction, ByVal esalId As Integer, ByVal d As SilaCurrencyEsalDraft, ByVal userId As Integer) As VelratoReceiptEntrySaveResult
         If c Is Nothing OrElse tx Is Nothing Then Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")
-        SilaStoreRepository.DemandWritable(c, tx)
+        VelratoStoreRepository.DemandWritable(c, tx)
         ' Only kinds 19 and 20 are handled here.
         If d.Kind <> 19 AndAlso d.Kind <> 20 Then Throw New InvalidOperationException("WEB_KIND_NOT_AVAILABLE")
         If d.DebitAccountId <= 0 OrElse d.CreditAccountId <= 0 Then Throw New InvalidOperationException("WEB_ACCOUNT_UNAVAILABLE")
@@ -136,7 +136,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         If d.DebitLocal <= 0D OrElse d.DebitLocal <> d.CreditLocal Then Throw New InvalidOperationException("WEB_AMOUNT_REQUIRED")
 
         ' Locks the voucher row so it cannot change between this read and the update.
-        Dim current = SilaStoreRepository.Table(c, tx, "SELECT DocumentNo,ISNULL(QaidID,0) QaidID,ISNULL(CurrID_ma,0) OldMa,ISNULL(CurrID_da,0) OldDa FROM dbo.TblEsal WITH(UPDLOCK,HOLDLOCK) WHERE EsalID=@e AND DocumentType=@s AND ISNULL(Del,0)=0", "@e", esalId, "@s", d.SheetId)
+        Dim current = VelratoStoreRepository.Table(c, tx, "SELECT DocumentNo,ISNULL(QaidID,0) QaidID,ISNULL(CurrID_ma,0) OldMa,ISNULL(CurrID_da,0) OldDa FROM dbo.TblEsal WITH(UPDLOCK,HOLDLOCK) WHERE EsalID=@e AND DocumentType=@s AND ISNULL(Del,0)=0", "@e", esalId, "@s", d.SheetId)
         If current.Rows.Count <> 1 Then Throw New InvalidOperationException("WEB_DOCUMENT_CHANGED")
         Dim qaidId = Convert.ToInt32(current.Rows(0)("QaidID"), System.Globalization.CultureInfo.InvariantCulture)
         If qaidId <= 0 Then Throw New InvalidOperationException("WEB_POSTING_CONTEXT")
@@ -149,14 +149,14 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         Dim oldCurrencyIds = New Integer() {Convert.ToInt32(current.Rows(0)("OldMa"), System.Globalization.CultureInfo.InvariantCulture), Convert.ToInt32(current.Rows(0)("OldDa"), System.Globalization.CultureInfo.InvariantCulture)}
         ' Accounts are read before the legs are deleted, so accounts that lose legs still get
         ' their balances refreshed.
-        Dim woodIds = SilaStoreRepository.Table(c, tx, "SELECT DISTINCT TreeID FROM dbo.TblQaid WHERE QaidID=@q AND TreeID>0", "@q", qaidId)
+        Dim woodIds = VelratoStoreRepository.Table(c, tx, "SELECT DISTINCT TreeID FROM dbo.TblQaid WHERE QaidID=@q AND TreeID>0", "@q", qaidId)
         Dim debitCost = CurrencySumCost(d.DebitCurrAmount, d.DebitCost)
         Dim creditCost = CurrencySumCost(d.CreditCurrAmount, d.CreditCost)
         Dim changed As Integer
         Dim now = DateTime.Now
         ' Setting EditUser also takes the voucher out of the waiting rebuild, which requires
         ' EditUser to be null.
-        Using command = SilaStoreRepository.Cmd(c, tx, "UPDATE dbo.TblEsal SET TreeID_ma=@ma,TreeID_da=@da,TreeName_da=@dname,TreeCostID_ma=NULLIF(@ccma,0),TreeCostID_da=NULLIF(@ccda,0),CurrID_ma=@cma,CurrSarf_ma=@rma,CurrCost_ma=@kma,CurrEsalAlQema_ma=@ama,EsalAlQema_ma=@lma,SumCurrCost_ma=@sma,CurrID_da=@cda,CurrSarf_da=@rda,CurrCost_da=@kda,CurrEsalAlQema_da=@ada,EsalAlQema_da=@lda,SumCurrCost_da=@sda,IsReEnterQema_ma=@direct,TreeID_Customer=NULLIF(@cust,0),EsalNote=@note,Del=0,EditUser=@u,EditDate=@date,EditTime=@time,DeleteUser=NULL,DeleteDate=NULL,DeleteTime=NULL WHERE EsalID=@e AND DocumentType=@s AND ISNULL(Del,0)=0",
+        Using command = VelratoStoreRepository.Cmd(c, tx, "UPDATE dbo.TblEsal SET TreeID_ma=@ma,TreeID_da=@da,TreeName_da=@dname,TreeCostID_ma=NULLIF(@ccma,0),TreeCostID_da=NULLIF(@ccda,0),CurrID_ma=@cma,CurrSarf_ma=@rma,CurrCost_ma=@kma,CurrEsalAlQema_ma=@ama,EsalAlQema_ma=@lma,SumCurrCost_ma=@sma,CurrID_da=@cda,CurrSarf_da=@rda,CurrCost_da=@kda,CurrEsalAlQema_da=@ada,EsalAlQema_da=@lda,SumCurrCost_da=@sda,IsReEnterQema_ma=@direct,TreeID_Customer=NULLIF(@cust,0),EsalNote=@note,Del=0,EditUser=@u,EditDate=@date,EditTime=@time,DeleteUser=NULL,DeleteDate=NULL,DeleteTime=NULL WHERE EsalID=@e AND DocumentType=@s AND ISNULL(Del,0)=0",
             "@ma", d.DebitAccountId, "@da", d.CreditAccountId, "@dname", d.CreditAccountName, "@ccma", d.DebitCostCenterId, "@ccda", d.CreditCostCenterId,
             "@cma", d.DebitCurrID, "@rma", d.DebitRate, "@kma", d.DebitCost, "@ama", d.DebitCurrAmount, "@lma", d.DebitLocal, "@sma", debitCost,
             "@cda", d.CreditCurrID, "@rda", d.CreditRate, "@kda", d.CreditCost, "@ada", d.CreditCurrAmount, "@lda", d.CreditLocal, "@sda", creditCost,
@@ -166,9 +166,9 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         ' Zero rows means the voucher was deleted or changed after the locked read.
         If changed <> 1 Then Throw New InvalidOperationException("WEB_DOCUMENT_CHANGED")
 
-        SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaidNo SET EditUser=@u,EditDate=@date,EditTime=@time WHERE QaidID=@q", "@u", userId, "@date", now.Date, "@time", now.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "@q", qaidId)
+        VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaidNo SET EditUser=@u,EditDate=@date,EditTime=@time WHERE QaidID=@q", "@u", userId, "@date", now.Date, "@time", now.ToString("HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture), "@q", qaidId)
         ' Every leg is removed and reinserted, so no old IDNumber survives an edit.
-        SilaStoreRepository.Exec(c, tx, "DELETE FROM dbo.TblQaid WHERE QaidID=@q", "@q", qaidId)
+        VelratoStoreRepository.Exec(c, tx, "DELETE FROM dbo.TblQaid WHERE QaidID=@q", "@q", qaidId)
         InsertCurrencyLegs(c, tx, d, qaidId, esalId, creditCost, 0, Nothing, Nothing, Nothing)
         Dim refreshedCurrencies As New HashSet(Of Integer)()
         ' The set ensures each currency is recalculated only once, and zero ids are skipped.
@@ -185,7 +185,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
 
     Private Shared Function HasCurrencyEsalCharges(ByVal c As SqlConnection, ByVal tx As SqlTransaction, ByVal esalId As Integer, ByVal sheetId As Integer) As Boolean
         ' A missing charge table counts as no charges.
-        Dim value = SilaStoreRepository.Table(c, tx, "IF OBJECT_ID(N'dbo.TblCurrencyEsalCharge', N'U') IS NULL SELECT 0 AS found ELSE SELECT CASE WHEN EXISTS(SELECT 1 FROM dbo.TblCurrencyEsalCharge WHERE DocumentType=@s AND EsalID=@e) THEN 1 ELSE 0 END AS found", "@s", sheetId, "@e", esalId)
+        Dim value = VelratoStoreRepository.Table(c, tx, "IF OBJECT_ID(N'dbo.TblCurrencyEsalCharge', N'U') IS NULL SELECT 0 AS found ELSE SELECT CASE WHEN EXISTS(SELECT 1 FROM dbo.TblCurrencyEsalCharge WHERE DocumentType=@s AND EsalID=@e) THEN 1 ELSE 0 END AS found", "@s", sheetId, "@e", esalId)
         Return value.Rows.Count = 1 AndAlso Convert.ToInt32(value.Rows(0)("found"), System.Globalization.CultureInfo.InvariantCulture) = 1
     End Function
 
@@ -198,7 +198,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
         ' and document, otherwise the call throws.
         If idNumber > 0 Then
             Dim changed As Integer
-            Using command = SilaStoreRepository.Cmd(c, tx, "UPDATE dbo.TblQaid SET TreeID=@tree,TreeCostID=@cc,Currma=@cma,Currda=@cda,ma=@ma,da=@da,DocumentWait=@wait,Note=@note,CurrID=@cur,CurrSarf=@rate,CurrCost=@cost,Del=0 WHERE IDNumber=@id AND QaidID=@q AND DocumentType=@s AND DocumentID=@e", "@tree", treeId, "@cc", costCenterId, "@cma", currMa, "@cda", currDa, "@ma", ma, "@da", da, "@wait", wait, "@note", note, "@cur", currId, "@rate", currSarf, "@cost", currCost, "@id", idNumber, "@q", qaidId, "@s", sheetId, "@e", esalId)
+            Using command = VelratoStoreRepository.Cmd(c, tx, "UPDATE dbo.TblQaid SET TreeID=@tree,TreeCostID=@cc,Currma=@cma,Currda=@cda,ma=@ma,da=@da,DocumentWait=@wait,Note=@note,CurrID=@cur,CurrSarf=@rate,CurrCost=@cost,Del=0 WHERE IDNumber=@id AND QaidID=@q AND DocumentType=@s AND DocumentID=@e", "@tree", treeId, "@cc", costCenterId, "@cma", currMa, "@cda", currDa, "@ma", ma, "@da", da, "@wait", wait, "@note", note, "@cur", currId, "@rate", currSarf, "@cost", currCost, "@id", idNumber, "@q", qaidId, "@s", sheetId, "@e", esalId)
                 changed = command.ExecuteNonQuery()
             End Using
             If changed <> 1 Then Throw New InvalidOperationException("WEB_DOCUMENT_CHANGED")
@@ -225,7 +225,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
                     ' Rows are replayed in document date order, and only from accounts held in
                     ' this currency. Waiting and deleted legs are skipped, so the order drives the
                     ' average.
-                    ds = SilaStoreRepository.Table(c, tx, "SELECT s.DocumentType, Currma, Currda, CurrCost, CurrSarf FROM TblQaidNo a JOIN TblQaid b ON a.QaidID=b.QaidID JOIN TblTree c ON b.TreeID=c.TreeID JOIN TblSheet s ON a.DocumentType=s.SheetID WHERE b.CurrID=@cur AND c.TreeCurrID=@cur AND b.DocumentWait<>1 AND b.Del<>1 ORDER BY a.DocumentDate ASC", "@cur", currId)
+                    ds = VelratoStoreRepository.Table(c, tx, "SELECT s.DocumentType, Currma, Currda, CurrCost, CurrSarf FROM TblQaidNo a JOIN TblQaid b ON a.QaidID=b.QaidID JOIN TblTree c ON b.TreeID=c.TreeID JOIN TblSheet s ON a.DocumentType=s.SheetID WHERE b.CurrID=@cur AND c.TreeCurrID=@cur AND b.DocumentWait<>1 AND b.Del<>1 ORDER BY a.DocumentDate ASC", "@cur", currId)
                 End Using
                 For Each r As DataRow In ds.Rows
                     Dim ma = CurrencyDecimal(r("Currma")), da = CurrencyDecimal(r("Currda"))
@@ -244,7 +244,7 @@ Partial Public NotInheritable Class SilaReceiptEntryService
                     End If
                 Next
             End If
-            SilaStoreRepository.Exec(c, tx, "UPDATE TblCurrency SET CurrCost=@cost, CurrMelsavel=@qty WHERE CurrID=@cur", "@cost", curmo, "@qty", mawj, "@cur", currId)
+            VelratoStoreRepository.Exec(c, tx, "UPDATE TblCurrency SET CurrCost=@cost, CurrMelsavel=@qty WHERE CurrID=@cur", "@cost", curmo, "@qty", mawj, "@cur", currId)
         End If
     End Sub
 

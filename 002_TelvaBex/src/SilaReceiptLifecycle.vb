@@ -273,7 +273,7 @@ Public NotInheritable Class SilaReceiptLifecycle
     Friend Shared Sub TransitionWithin(connection As SqlClient.SqlConnection, transaction As SqlClient.SqlTransaction, receipt As Long, sheet As Long, kind As Long, expected As Long, actor As Long, baseCurrency As Long, authorize As Func(Of VelratoPermissionContext, Boolean))
         ' expected must be 0 or 1 because the new state is computed as 1 - expected.
         If receipt <= 0 OrElse sheet <= 0 OrElse (expected <> 0 AndAlso expected <> 1) Then Throw New ArgumentException("هوية الإيصال أو حالته غير صحيحة.")
-        SilaStoreRepository.DemandWritable(connection, transaction)
+        VelratoStoreRepository.DemandWritable(connection, transaction)
         SilaInventoryAtomicOperations.AcquireInvoicePostingLock(connection, transaction)
         ' Owned by the transaction, so the lock ends at commit or rollback. With a zero timeout it
         ' fails at once while another session holds the BeginEdit lease on this receipt, so a

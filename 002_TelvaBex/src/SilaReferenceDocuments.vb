@@ -178,7 +178,7 @@ Public NotInheritable Class SilaReferenceDocuments
         Using connection As New SqlConnection(cs)
             connection.Open()
             Dim identity As DataTable =
-                SilaStoreRepository.Table(connection, Nothing,
+                VelratoStoreRepository.Table(connection, Nothing,
                     "SELECT TOP(1) ISNULL(DocumentType,0) AS FormType, ISNULL(SheetName,N'') AS SheetName FROM dbo.TblSheet WHERE SheetID=@s",
                     "@s", sheetId)
             ' A missing sheet leaves formType at 0, which has no family and ends as NoBuilder.
@@ -220,7 +220,7 @@ Public NotInheritable Class SilaReferenceDocuments
                 ' Only these two fixed fragments are concatenated; the ids stay parameters. The
                 ' row must also belong to the given sheet.
                 Dim table As String = If(docFamily = "invoice", "TblFatora WHERE FatoraID=@d", "TblEsal WHERE EsalID=@d")
-                Dim classification As Object = SilaStoreRepository.Scalar(connection, Nothing,
+                Dim classification As Object = VelratoStoreRepository.Scalar(connection, Nothing,
                     "SELECT ISNULL(DocumentClassification,0) FROM dbo." & table & " AND DocumentType=@s",
                     "@d", documentId, "@s", sheetId)
                 ' A missing row and a row classified above the clearance both end as NotFound, so
@@ -279,7 +279,7 @@ Public NotInheritable Class SilaReferenceDocuments
             ' new row grants AllowPrintFatora in the column's own type: True for bit, 1 for a
             ' number. The other security columns stay DBNull.
             If SilaOfflineActor.IsSilaAdministrator(userNo) Then
-                account = SilaStoreRepository.Table(connection, Nothing,
+                account = VelratoStoreRepository.Table(connection, Nothing,
                     "SELECT TOP(0) g.*,CONVERT(nvarchar(200),N'') AS PrintUserName,CONVERT(nvarchar(500),N'') AS PrintUserSingPath FROM dbo.TblSecurity g")
                 Dim row As DataRow = account.NewRow()
                 row("PrintUserName") = "Administrator"
@@ -293,7 +293,7 @@ Public NotInheritable Class SilaReferenceDocuments
             Else
                 ' The LEFT JOIN still returns one row for a user without a group, with null
                 ' security columns.
-                account = SilaStoreRepository.Table(connection, Nothing,
+                account = VelratoStoreRepository.Table(connection, Nothing,
                     "SELECT g.*,u.UserName AS PrintUserName,ISNULL(u.UserSingPath,N'') AS PrintUserSingPath " &
                     "FROM dbo.TblUser u LEFT JOIN dbo.TblSecurity g ON g.GroupNo=u.GroupNo WHERE u.UserNo=@u",
                     "@u", userNo)
@@ -308,18 +308,18 @@ Public NotInheritable Class SilaReferenceDocuments
             ' The row for the user's group wins over the shared row with group 0. For group 0 both
             ' orderings are equal, so IDNumber decides. Example: group 5 with rows for 5 and 0
             ' takes the group 5 row.
-            Dim prog As DataTable = SilaStoreRepository.Table(connection, Nothing,
+            Dim prog As DataTable = VelratoStoreRepository.Table(connection, Nothing,
                 "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0) IN(@g,0) " &
                 "ORDER BY CASE WHEN ISNULL(ProgGroupNo,0)=@g AND @g<>0 THEN 0 ELSE 1 END,IDNumber", "@g", user.Web.GroupNo)
             If prog.Rows.Count = 0 Then Return Nothing
             user.Prog = prog.Rows(0)
-            Dim baseProg As DataTable = SilaStoreRepository.Table(connection, Nothing,
+            Dim baseProg As DataTable = VelratoStoreRepository.Table(connection, Nothing,
                 "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber")
             ' The shared company row is required; without it printing is not allowed.
             If baseProg.Rows.Count <> 1 Then Return Nothing
             SilaDocumentClassification.ApplyCompanySetting(user.Prog, baseProg.Rows(0))
 
-            Dim company As DataTable = SilaStoreRepository.Table(connection, Nothing,
+            Dim company As DataTable = VelratoStoreRepository.Table(connection, Nothing,
                 "SELECT TOP(1) ISNULL(ps.CurrID,1) CurrID,ISNULL(cu.CurrName,N'') CurrName " &
                 "FROM dbo.TblProgSetting ps LEFT JOIN dbo.TblCurrency cu ON cu.CurrID=ps.CurrID " &
                 "WHERE ISNULL(ps.ProgGroupNo,0)=0 ORDER BY ps.IDNumber")

@@ -13,7 +13,7 @@ Friend NotInheritable Class SilaReportStudioDelivery
                 ' The app lock is owned by the transaction, so concurrent callers create the
                 ' tables one at a time and the lock is released at commit. A wait longer than 10
                 ' seconds makes sp_getapplock return a negative code, and this raises error 51411.
-                SilaStoreRepository.Exec(c, tx, "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource=N'SilaReportStudioDelivery',@LockMode=N'Exclusive',@LockOwner=N'Transaction',@LockTimeout=10000; IF @r<0 THROW 51411,'Delivery schema busy',1; IF OBJECT_ID(N'dbo.SilaReportStudioArtifact',N'U') IS NULL CREATE TABLE dbo.SilaReportStudioArtifact(RunID uniqueidentifier NOT NULL PRIMARY KEY,UserNo bigint NOT NULL,DefinitionHash varchar(64) NOT NULL,PdfHash varchar(64) NOT NULL,Pdf varbinary(max) NULL,FileName nvarchar(200) NOT NULL,PrivacyGeneration bigint NOT NULL,NativeGeneration nvarchar(max) NOT NULL,SourceBinding nvarchar(400) NOT NULL,WebAuthority nvarchar(max) NULL,CreatedUtc datetime2 NOT NULL DEFAULT SYSUTCDATETIME(),ExpiresUtc datetime2 NOT NULL); IF OBJECT_ID(N'dbo.SilaReportStudioDelivery',N'U') IS NULL CREATE TABLE dbo.SilaReportStudioDelivery(RequestID uniqueidentifier NOT NULL PRIMARY KEY,RunID uniqueidentifier NOT NULL,UserNo bigint NOT NULL,AccountID bigint NOT NULL,Recipient nvarchar(40) NOT NULL,MessageText nvarchar(600) NOT NULL,PdfHash varchar(64) NOT NULL,CreatedUtc datetime2 NOT NULL DEFAULT SYSUTCDATETIME());")
+                VelratoStoreRepository.Exec(c, tx, "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource=N'SilaReportStudioDelivery',@LockMode=N'Exclusive',@LockOwner=N'Transaction',@LockTimeout=10000; IF @r<0 THROW 51411,'Delivery schema busy',1; IF OBJECT_ID(N'dbo.SilaReportStudioArtifact',N'U') IS NULL CREATE TABLE dbo.SilaReportStudioArtifact(RunID uniqueidentifier NOT NULL PRIMARY KEY,UserNo bigint NOT NULL,DefinitionHash varchar(64) NOT NULL,PdfHash varchar(64) NOT NULL,Pdf varbinary(max) NULL,FileName nvarchar(200) NOT NULL,PrivacyGeneration bigint NOT NULL,NativeGeneration nvarchar(max) NOT NULL,SourceBinding nvarchar(400) NOT NULL,WebAuthority nvarchar(max) NULL,CreatedUtc datetime2 NOT NULL DEFAULT SYSUTCDATETIME(),ExpiresUtc datetime2 NOT NULL); IF OBJECT_ID(N'dbo.SilaReportStudioDelivery',N'U') IS NULL CREATE TABLE dbo.SilaReportStudioDelivery(RequestID uniqueidentifier NOT NULL PRIMARY KEY,RunID uniqueidentifier NOT NULL,UserNo bigint NOT NULL,AccountID bigint NOT NULL,Recipient nvarchar(40) NOT NULL,MessageText nvarchar(600) NOT NULL,PdfHash varchar(64) NOT NULL,CreatedUtc datetime2 NOT NULL DEFAULT SYSUTCDATETIME());")
                 tx.Commit()
             End Using
         End Using
@@ -33,7 +33,7 @@ Friend NotInheritable Class SilaReportStudioDelivery
                 ' Each capture clears the bytes of expired artifacts but keeps their rows. A later
                 ' send can then report expiry instead of an unknown report. A new artifact expires
                 ' one day after capture, by the server clock.
-                SilaStoreRepository.Exec(c, tx, "UPDATE dbo.SilaReportStudioArtifact SET Pdf=NULL WHERE Pdf IS NOT NULL AND ExpiresUtc<=SYSUTCDATETIME(); INSERT dbo.SilaReportStudioArtifact(RunID,UserNo,DefinitionHash,PdfHash,Pdf,FileName,NativeGeneration,SourceBinding,PrivacyGeneration,WebAuthority,ExpiresUtc) VALUES(@run,@u,@hash,@pdfhash,@pdf,@file,@g,@binding,@privacy,@web,DATEADD(day,1,SYSUTCDATETIME()))",
+                VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.SilaReportStudioArtifact SET Pdf=NULL WHERE Pdf IS NOT NULL AND ExpiresUtc<=SYSUTCDATETIME(); INSERT dbo.SilaReportStudioArtifact(RunID,UserNo,DefinitionHash,PdfHash,Pdf,FileName,NativeGeneration,SourceBinding,PrivacyGeneration,WebAuthority,ExpiresUtc) VALUES(@run,@u,@hash,@pdfhash,@pdf,@file,@g,@binding,@privacy,@web,DATEADD(day,1,SYSUTCDATETIME()))",
                     "@run", rendered.RunID, "@u", context.Actor, "@hash", rendered.DefinitionHash, "@pdfhash", Hash(rendered.Pdf), "@pdf", rendered.Pdf, "@file", "SilaReport-" & rendered.RunID.ToString("N") & ".pdf",
                     "@g", context.Generation, "@binding", context.SourceBinding, "@privacy", context.PrivacyGeneration,
                     "@web", If(web Is Nothing, DBNull.Value, CObj(SilaAiArtifactAuthority.ToMetadata(web).ToString(Newtonsoft.Json.Formatting.None))))
@@ -69,12 +69,12 @@ Friend NotInheritable Class SilaReportStudioDelivery
                     ' A web send must point to exactly one finished PDF print job of this user,
                     ' run and definition. Its bytes must hash to the artifact hash, so the file
                     ' sent is the one that was shown.
-                    Dim printRows = SilaStoreRepository.Table(c, tx, "SELECT Pdf FROM sila_web.PrintJob WHERE JobID=@job AND UserNo=@u AND AiRunID=@run AND AiDefinitionHash=@hash AND Kind='assistant' AND State='done' AND Output='pdf'", "@job", printJobId, "@u", context.Actor, "@run", runId, "@hash", definitionHash).Rows
+                    Dim printRows = VelratoStoreRepository.Table(c, tx, "SELECT Pdf FROM sila_web.PrintJob WHERE JobID=@job AND UserNo=@u AND AiRunID=@run AND AiDefinitionHash=@hash AND Kind='assistant' AND State='done' AND Output='pdf'", "@job", printJobId, "@u", context.Actor, "@run", runId, "@hash", definitionHash).Rows
                     If printRows.Count <> 1 OrElse printRows(0)(0) Is DBNull.Value OrElse Hash(CType(printRows(0)(0), Byte())) <> CStr(artifactRow("PdfHash")) Then Throw New UnauthorizedAccessException("ملف المعاينة غير متاح.")
                 End If
                 ' The guard lets this query run before the outbox table exists. Only requests that
                 ' are already in the outbox count as existing.
-                Dim existing = SilaStoreRepository.Table(c, tx, "IF OBJECT_ID(N'dbo.TblWhatsAppOutbox',N'U') IS NOT NULL SELECT o.JobStatus,d.MessageText,d.Recipient,d.PdfHash,o.MessageText QueueText,o.RecipientE164 QueueRecipient,o.SourceId FROM dbo.TblWhatsAppOutbox o JOIN dbo.SilaReportStudioDelivery d ON d.RequestID=o.RequestId WHERE d.RequestID=@id AND d.UserNo=@u AND d.RunID=@run AND d.AccountID=@account AND o.SourceKind=N'SilaAi.Report'", "@id", requestId, "@u", context.Actor, "@run", runId, "@account", accountId).Rows
+                Dim existing = VelratoStoreRepository.Table(c, tx, "IF OBJECT_ID(N'dbo.TblWhatsAppOutbox',N'U') IS NOT NULL SELECT o.JobStatus,d.MessageText,d.Recipient,d.PdfHash,o.MessageText QueueText,o.RecipientE164 QueueRecipient,o.SourceId FROM dbo.TblWhatsAppOutbox o JOIN dbo.SilaReportStudioDelivery d ON d.RequestID=o.RequestId WHERE d.RequestID=@id AND d.UserNo=@u AND d.RunID=@run AND d.AccountID=@account AND o.SourceKind=N'SilaAi.Report'", "@id", requestId, "@u", context.Actor, "@run", runId, "@account", accountId).Rows
                 If existing.Count > 0 Then
                     Dim row = existing(0)
                     ' The request was already queued. Every saved field and queued field must
@@ -120,9 +120,9 @@ Friend NotInheritable Class SilaReportStudioDelivery
                 phone = normalized
                 ' UPDLOCK with HOLDLOCK makes concurrent sends with the same request id wait here.
                 ' The later one sees the inserted row and must match it.
-                Dim rows = SilaStoreRepository.Table(c, tx, "SELECT Recipient,MessageText,PdfHash FROM dbo.SilaReportStudioDelivery WITH(UPDLOCK,HOLDLOCK) WHERE RequestID=@id", "@id", requestId).Rows
+                Dim rows = VelratoStoreRepository.Table(c, tx, "SELECT Recipient,MessageText,PdfHash FROM dbo.SilaReportStudioDelivery WITH(UPDLOCK,HOLDLOCK) WHERE RequestID=@id", "@id", requestId).Rows
                 If rows.Count = 0 Then
-                    SilaStoreRepository.Exec(c, tx, "INSERT dbo.SilaReportStudioDelivery(RequestID,RunID,UserNo,AccountID,Recipient,MessageText,PdfHash) VALUES(@id,@run,@u,@account,@phone,@message,@hash)", "@id", requestId, "@run", runId, "@u", context.Actor, "@account", accountId, "@phone", normalized, "@message", message, "@hash", pdfHash)
+                    VelratoStoreRepository.Exec(c, tx, "INSERT dbo.SilaReportStudioDelivery(RequestID,RunID,UserNo,AccountID,Recipient,MessageText,PdfHash) VALUES(@id,@run,@u,@account,@phone,@message,@hash)", "@id", requestId, "@run", runId, "@u", context.Actor, "@account", accountId, "@phone", normalized, "@message", message, "@hash", pdfHash)
                 ElseIf CStr(rows(0)(0)) <> normalized OrElse CStr(rows(0)(1)) <> message OrElse CStr(rows(0)(2)) <> pdfHash Then
                     Throw New DBConcurrencyException("تغيرت بيانات طلب الإرسال؛ أعد المعاينة لإنشاء طلب جديد.")
                 End If
@@ -164,7 +164,7 @@ Friend NotInheritable Class SilaReportStudioDelivery
     Private Shared Function Artifact(c As SqlConnection, tx As SqlTransaction, run As Guid, actor As Long, source As String) As DataRow
         ' HOLDLOCK keeps the artifact row fixed until commit. Expired uses the same server clock
         ' that set ExpiresUtc.
-        Dim rows = SilaStoreRepository.Table(c, tx, "SELECT *,CAST(CASE WHEN ExpiresUtc<=SYSUTCDATETIME() THEN 1 ELSE 0 END AS bit) Expired FROM dbo.SilaReportStudioArtifact WITH(HOLDLOCK) WHERE RunID=@run AND UserNo=@u", "@run", run, "@u", actor).Rows
+        Dim rows = VelratoStoreRepository.Table(c, tx, "SELECT *,CAST(CASE WHEN ExpiresUtc<=SYSUTCDATETIME() THEN 1 ELSE 0 END AS bit) Expired FROM dbo.SilaReportStudioArtifact WITH(HOLDLOCK) WHERE RunID=@run AND UserNo=@u", "@run", run, "@u", actor).Rows
         If rows.Count <> 1 Then Throw New UnauthorizedAccessException("التقرير غير متاح لهذا المستخدم.")
         Dim row = rows(0)
         ' The permission snapshot saved at capture must still match the current privacy
@@ -176,17 +176,17 @@ Friend NotInheritable Class SilaReportStudioDelivery
     End Function
 
     Private Shared Function AccountRow(c As SqlConnection, tx As SqlTransaction, account As Long) As DataRow
-        Dim rows = SilaStoreRepository.Table(c, tx, "SELECT TreeName,ContCode,MobileNo FROM dbo.TblTree WITH(UPDLOCK,HOLDLOCK) WHERE TreeID=@id AND ISNULL(Del,0)=0 AND ISNULL(HideTree,0)=0", "@id", account).Rows
+        Dim rows = VelratoStoreRepository.Table(c, tx, "SELECT TreeName,ContCode,MobileNo FROM dbo.TblTree WITH(UPDLOCK,HOLDLOCK) WHERE TreeID=@id AND ISNULL(Del,0)=0 AND ISNULL(HideTree,0)=0", "@id", account).Rows
         If rows.Count <> 1 Then Throw New UnauthorizedAccessException("حساب المستلم غير متاح.")
         ' This walks up the parent chain and refuses any account under the treasury or bank roots.
         ' A chain deeper than 20 levels raises an SQL error instead of passing.
-        If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "WITH parents AS (SELECT TreeID,TreeParentID FROM dbo.TblTree WHERE TreeID=@id UNION ALL SELECT t.TreeID,t.TreeParentID FROM dbo.TblTree t JOIN parents p ON t.TreeID=p.TreeParentID) SELECT COUNT(*) FROM parents p JOIN dbo.TblTreeStatic s ON p.TreeID IN(s.TreeID_Khazena,s.TreeID_Bank) OPTION(MAXRECURSION 20)", "@id", account), CultureInfo.InvariantCulture) <> 0 Then Throw New ArgumentException("اختر حساب العميل أو المورد؛ الخزينة والمصرف ليسا مستلمًا.")
+        If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "WITH parents AS (SELECT TreeID,TreeParentID FROM dbo.TblTree WHERE TreeID=@id UNION ALL SELECT t.TreeID,t.TreeParentID FROM dbo.TblTree t JOIN parents p ON t.TreeID=p.TreeParentID) SELECT COUNT(*) FROM parents p JOIN dbo.TblTreeStatic s ON p.TreeID IN(s.TreeID_Khazena,s.TreeID_Bank) OPTION(MAXRECURSION 20)", "@id", account), CultureInfo.InvariantCulture) <> 0 Then Throw New ArgumentException("اختر حساب العميل أو المورد؛ الخزينة والمصرف ليسا مستلمًا.")
         Return rows(0)
     End Function
 
     Friend Shared Sub VerifyQueue(c As SqlConnection, tx As SqlTransaction, request As SilaWhatsAppEnqueueRequest, source As String)
         If Not request.UserId.HasValue Then Throw New UnauthorizedAccessException
-        Dim rows = SilaStoreRepository.Table(c, tx, "SELECT * FROM dbo.SilaReportStudioDelivery WITH(HOLDLOCK) WHERE RequestID=@id AND UserNo=@u", "@id", request.RequestId, "@u", request.UserId.Value).Rows
+        Dim rows = VelratoStoreRepository.Table(c, tx, "SELECT * FROM dbo.SilaReportStudioDelivery WITH(HOLDLOCK) WHERE RequestID=@id AND UserNo=@u", "@id", request.RequestId, "@u", request.UserId.Value).Rows
         If rows.Count <> 1 Then Throw New UnauthorizedAccessException
         Dim row = rows(0), runId = CType(row("RunID"), Guid), account = CLng(row("AccountID")), artifactRow = Artifact(c, tx, runId, request.UserId.Value, source), recipientRow = AccountRow(c, tx, account)
         ' Everything is derived again from the saved delivery row, not from the request. Any
@@ -209,7 +209,7 @@ Friend NotInheritable Class SilaReportStudioDelivery
     Friend Shared Function CanDispatch(c As SqlConnection, request As Guid, actor As Long, sourceId As String, source As String) As Boolean
         Try
             Using tx = c.BeginTransaction(Data.IsolationLevel.Serializable)
-                Dim rows = SilaStoreRepository.Table(c, tx, "SELECT RunID,AccountID,Recipient FROM dbo.SilaReportStudioDelivery WHERE RequestID=@id AND UserNo=@u", "@id", request, "@u", actor).Rows
+                Dim rows = VelratoStoreRepository.Table(c, tx, "SELECT RunID,AccountID,Recipient FROM dbo.SilaReportStudioDelivery WHERE RequestID=@id AND UserNo=@u", "@id", request, "@u", actor).Rows
                 If rows.Count <> 1 Then Return False
                 Dim runId = CType(rows(0)(0), Guid), account = CLng(rows(0)(1))
                 If sourceId <> runId.ToString("N") & ":" & account.ToString(CultureInfo.InvariantCulture) Then Return False

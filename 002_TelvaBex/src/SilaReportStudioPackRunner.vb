@@ -125,13 +125,13 @@ Friend NotInheritable Class SilaReportStudioPackRunner
                 sql2.Open()
                 If ctx.IsWeb Then
                     ' installs the request's web session onto this connection and checks that it belongs to the user
-                    SilaStoreRepository.Exec(sql2, Nothing,
+                    VelratoStoreRepository.Exec(sql2, Nothing,
                         "EXEC sys.sp_set_session_context @key=N'sila_privacy_session',@value=NULL; " &
                         "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@session",
                         "@session", ctx.WebSessionID)
                     ' Exactly one matching row is required; zero rows or several rows both deny
                     ' the run.
-                    If Convert.ToInt64(SilaStoreRepository.Scalar(sql2, Nothing,
+                    If Convert.ToInt64(VelratoStoreRepository.Scalar(sql2, Nothing,
                         "SELECT COUNT(*) FROM sila_web.v1_ctx() WHERE UserNo=@actor AND SessionID=@session",
                         "@actor", ctx.Actor, "@session", ctx.WebSessionID), CultureInfo.InvariantCulture) <> 1 Then
                         Throw New UnauthorizedAccessException()

@@ -24,7 +24,7 @@ Friend NotInheritable Class SilaReportStudioScope
                 If context.WorkBranch <= 0L Then Return " AND 1=0 "
                 ' The main branch is the lowest BranchID among non-deleted main branches, or 0
                 ' when none exists, which is refused below.
-                Dim mainBranchId = Convert.ToInt64(SilaStoreRepository.Scalar(connection, transaction,
+                Dim mainBranchId = Convert.ToInt64(VelratoStoreRepository.Scalar(connection, transaction,
                     "SELECT ISNULL((SELECT TOP(1) BranchID FROM dbo.TblBranch WITH(HOLDLOCK) WHERE Del=0 AND ISNULL(IsMainBranch,0)<>0 ORDER BY BranchID),0)"), Globalization.CultureInfo.InvariantCulture)
                 If mainBranchId <= 0L Then Throw New UnauthorizedAccessException("تعذر تحديد الفرع الرئيسي.")
                 Dim unrestricted As Boolean = context.Actor = 0L OrElse context.ReportAllowed("ShowAllBranches")
@@ -116,7 +116,7 @@ Friend NotInheritable Class SilaReportAccountBalancesProvider
                 baseConnection.Open()
                 ' The base currency is read before the currency checks. Because the currency falls
                 ' back to it, a base of 0 with no currency requested ends as Invalid.
-                baseCurrency = Convert.ToInt64(SilaStoreRepository.Scalar(baseConnection, Nothing, "SELECT TOP(1) CurrID FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber"), Globalization.CultureInfo.InvariantCulture)
+                baseCurrency = Convert.ToInt64(VelratoStoreRepository.Scalar(baseConnection, Nothing, "SELECT TOP(1) CurrID FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber"), Globalization.CultureInfo.InvariantCulture)
             End Using
             ' A missing or zero currency_id means the base currency.
             Dim currency As Long = If(requestedCurrency.GetValueOrDefault() = 0L, baseCurrency, requestedCurrency.Value)
@@ -129,7 +129,7 @@ Friend NotInheritable Class SilaReportAccountBalancesProvider
             Dim currencyName As String
             Using connection As New SqlConnection(context.Source)
                 connection.Open()
-                Dim rows = SilaStoreRepository.Table(connection, Nothing, "SELECT CurrName FROM dbo.TblCurrency WHERE CurrID=@id", "@id", currency)
+                Dim rows = VelratoStoreRepository.Table(connection, Nothing, "SELECT CurrName FROM dbo.TblCurrency WHERE CurrID=@id", "@id", currency)
                 ' The currency must match exactly one row.
                 If rows.Rows.Count <> 1 Then Return SilaReportProviderResult.Failed(SilaReportProviderState.Invalid, "العملة المحددة غير موجودة.")
                 currencyName = Convert.ToString(rows.Rows(0)("CurrName"), Globalization.CultureInfo.InvariantCulture)
@@ -272,13 +272,13 @@ Friend NotInheritable Class SilaReportStudioDimensionValidation
                 If SilaPermissionPriorPolicyStore.CurrentNativeGenerationWithin(connection, transaction, context.Actor) <> context.Generation OrElse SilaPermissionPriorPolicyStore.ReadSourceBinding(connection, transaction) <> context.SourceBinding Then Throw New UnauthorizedAccessException()
                 ' Exactly one row with Del not equal to 1 must exist; a NULL Del counts as not
                 ' deleted.
-                If cost.HasValue AndAlso (cost.Value <= 0L OrElse Convert.ToInt64(SilaStoreRepository.Scalar(
+                If cost.HasValue AndAlso (cost.Value <= 0L OrElse Convert.ToInt64(VelratoStoreRepository.Scalar(
                     connection, transaction,
                     "SELECT COUNT_BIG(*) FROM dbo.TblTreeCost WHERE TreeCostID=@id AND ISNULL(Del,0)<>1",
                     "@id", cost.Value), Globalization.CultureInfo.InvariantCulture) <> 1L) Then
                     Throw New ArgumentException("مركز التكلفة غير موجود أو محذوف.")
                 End If
-                If project.HasValue AndAlso (project.Value <= 0L OrElse Convert.ToInt64(SilaStoreRepository.Scalar(
+                If project.HasValue AndAlso (project.Value <= 0L OrElse Convert.ToInt64(VelratoStoreRepository.Scalar(
                     connection, transaction,
                     "SELECT COUNT_BIG(*) FROM dbo.TblProject WHERE ProjectID=@id AND ISNULL(Del,0)<>1",
                     "@id", project.Value), Globalization.CultureInfo.InvariantCulture) <> 1L) Then

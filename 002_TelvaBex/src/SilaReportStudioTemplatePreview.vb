@@ -59,7 +59,7 @@ Friend NotInheritable Class SilaReportStudioTemplatePreview
         Using connection As New SqlConnection(builder.ConnectionString)
             connection.Open()
             If context.IsWeb Then
-                SilaStoreRepository.Exec(connection, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_privacy_session',@value=NULL; EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@session", New Object() {"@session", context.WebSessionID})
+                VelratoStoreRepository.Exec(connection, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_privacy_session',@value=NULL; EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@session", New Object() {"@session", context.WebSessionID})
             End If
             ' Serializable isolation with the company read lock keeps the generation check and the
             ' lookup consistent. A generation mismatch means permissions changed after the context
@@ -83,7 +83,7 @@ Friend NotInheritable Class SilaReportStudioTemplatePreview
                 Dim keyColumn As String = If(target.Family = "invoice", "FatoraID", "EsalID")
                 ' Only literal table and column names are concatenated. Sheet and actor go as
                 ' parameters. The newest document is picked by IDNumber.
-                Dim value As Object = SilaStoreRepository.Scalar(connection, transaction, "SELECT TOP(1) a." & keyColumn & " FROM dbo." & table & " a WHERE a.DocumentType=@sheet AND ISNULL(a.Del,0)=0 AND ISNULL(a.DocumentWait,0)=0 AND (" & resourceRows & ")" & ownRows & branchFilter & " ORDER BY a.IDNumber DESC", New Object() {"@sheet", target.Sheet, "@actor", context.Actor})
+                Dim value As Object = VelratoStoreRepository.Scalar(connection, transaction, "SELECT TOP(1) a." & keyColumn & " FROM dbo." & table & " a WHERE a.DocumentType=@sheet AND ISNULL(a.Del,0)=0 AND ISNULL(a.DocumentWait,0)=0 AND (" & resourceRows & ")" & ownRows & branchFilter & " ORDER BY a.IDNumber DESC", New Object() {"@sheet", target.Sheet, "@actor", context.Actor})
                 transaction.Commit()
                 Return If(value Is Nothing OrElse IsDBNull(value), 0L, Convert.ToInt64(value, CultureInfo.InvariantCulture))
             End Using

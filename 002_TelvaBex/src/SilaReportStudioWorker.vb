@@ -76,10 +76,10 @@ Friend NotInheritable Class SilaReportStudioWorker
                 connection.Open()
                 ' If the claim procedure is not installed, this returns False, the same result as
                 ' an empty queue.
-                If Convert.ToInt32(SilaStoreRepository.Scalar(connection, Nothing, "SELECT CASE WHEN OBJECT_ID(N'sila_web.report_studio_claim',N'P') IS NULL THEN 0 ELSE 1 END"), CultureInfo.InvariantCulture) = 0 Then Return False
+                If Convert.ToInt32(VelratoStoreRepository.Scalar(connection, Nothing, "SELECT CASE WHEN OBJECT_ID(N'sila_web.report_studio_claim',N'P') IS NULL THEN 0 ELSE 1 END"), CultureInfo.InvariantCulture) = 0 Then Return False
                 ' Each claim uses a fresh worker ID and a 600-second lease. The returned
                 ' LeaseToken must accompany the later complete or fail call.
-                Dim table = SilaStoreRepository.Table(connection, Nothing, "EXEC sila_web.report_studio_claim @WorkerID=@worker,@LeaseSeconds=600", "@worker", Guid.NewGuid())
+                Dim table = VelratoStoreRepository.Table(connection, Nothing, "EXEC sila_web.report_studio_claim @WorkerID=@worker,@LeaseSeconds=600", "@worker", Guid.NewGuid())
                 If table.Rows.Count = 0 Then Return False
                 request = table.Rows(0)
             End Using
@@ -193,7 +193,7 @@ Friend NotInheritable Class SilaReportStudioWorker
                 connection.Open()
                 ' The lease token lets the procedure reject a completion from a worker whose lease
                 ' was reclaimed.
-                SilaStoreRepository.Exec(connection, Nothing, "EXEC sila_web.report_studio_complete @RequestID=@request,@LeaseToken=@lease,@ResultJson=@result,@AuthorityJson=@authority",
+                VelratoStoreRepository.Exec(connection, Nothing, "EXEC sila_web.report_studio_complete @RequestID=@request,@LeaseToken=@lease,@ResultJson=@result,@AuthorityJson=@authority",
                     "@request", requestID, "@lease", leaseToken, "@result", result.ToString(Newtonsoft.Json.Formatting.None), "@authority", SilaAiArtifactAuthority.ToMetadata(artifacts).ToString(Newtonsoft.Json.Formatting.None))
             End Using
         Catch ex As Exception
@@ -211,7 +211,7 @@ Friend NotInheritable Class SilaReportStudioWorker
             Try
                 Using connection As New SqlConnection(source)
                     connection.Open()
-                    SilaStoreRepository.Exec(connection, Nothing, "EXEC sila_web.report_studio_fail @RequestID=@request,@LeaseToken=@lease,@Code=@code,@Message=@message", "@request", requestID, "@lease", leaseToken, "@code", code, "@message", message)
+                    VelratoStoreRepository.Exec(connection, Nothing, "EXEC sila_web.report_studio_fail @RequestID=@request,@LeaseToken=@lease,@Code=@code,@Message=@message", "@request", requestID, "@lease", leaseToken, "@code", code, "@message", message)
                 End Using
             Catch failure As Exception
                 SilaFailureDiagnostics.Capture(failure, "ReportStudio.Worker.Fail", "", Nothing)

@@ -22,7 +22,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
         ' one being read.
         If Not String.Equals(connection.DataSource, s.DataSource, StringComparison.OrdinalIgnoreCase) OrElse Not String.Equals(connection.Database, s.InitialCatalog, StringComparison.OrdinalIgnoreCase) Then Throw New UnauthorizedAccessException("مصدر كشف الحساب غير مطابق.")
         SilaPermissionPriorPolicyStore.LockCompanyForRead(connection, tx)
-        Dim c = SilaStoreRepository.Table(connection, tx, "SELECT c.UserNo,d.CurrentBranchID,s.EffectiveBranchID,p.CurrID FROM sila_web.v1_ctx() c " &
+        Dim c = VelratoStoreRepository.Table(connection, tx, "SELECT c.UserNo,d.CurrentBranchID,s.EffectiveBranchID,p.CurrID FROM sila_web.v1_ctx() c " &
             "CROSS APPLY sila_web.v1_core_dimension_context(c.SessionID) d CROSS APPLY sila_web.v1_fn_financial_branch_selection(@b) s " &
             "CROSS APPLY(SELECT TOP(1) CurrID FROM dbo.TblProgSetting WITH(HOLDLOCK) WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber) p " &
             "WHERE c.SessionID=@session AND c.UserNo=@actor AND s.EffectiveBranchID>=0 AND EXISTS(SELECT 1 FROM sila_web.v1_user_capabilities k WHERE k.CapabilityKey=@capability AND k.Allowed=1)",
@@ -48,7 +48,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
             ' The recursive walk starts at the cash-box root and collects its undeleted
             ' descendants. The tree must be among them exactly once; a subtree deeper than 100
             ' levels makes the query fail rather than return a partial list.
-            If Convert.ToInt32(SilaStoreRepository.Scalar(connection, tx, "WITH cash AS(SELECT t.TreeID FROM dbo.TblTree t WHERE t.TreeID=(SELECT TOP(1) TreeID_Khazena FROM dbo.TblTreeStatic ORDER BY IDNumber) AND ISNULL(t.Del,0)=0 UNION ALL SELECT t.TreeID FROM dbo.TblTree t JOIN cash p ON t.TreeParentID=p.TreeID WHERE ISNULL(t.Del,0)=0) SELECT COUNT(*) FROM cash WHERE TreeID=@tree OPTION(MAXRECURSION 100)", "@tree", treeID), Globalization.CultureInfo.InvariantCulture) <> 1 Then Throw New UnauthorizedAccessException("الحساب خارج نطاق الخزائن.")
+            If Convert.ToInt32(VelratoStoreRepository.Scalar(connection, tx, "WITH cash AS(SELECT t.TreeID FROM dbo.TblTree t WHERE t.TreeID=(SELECT TOP(1) TreeID_Khazena FROM dbo.TblTreeStatic ORDER BY IDNumber) AND ISNULL(t.Del,0)=0 UNION ALL SELECT t.TreeID FROM dbo.TblTree t JOIN cash p ON t.TreeParentID=p.TreeID WHERE ISNULL(t.Del,0)=0) SELECT COUNT(*) FROM cash WHERE TreeID=@tree OPTION(MAXRECURSION 100)", "@tree", treeID), Globalization.CultureInfo.InvariantCulture) <> 1 Then Throw New UnauthorizedAccessException("الحساب خارج نطاق الخزائن.")
         End If
         DemandStatementLegacyColumns(legacy)
         Dim cardCostID = SilaFinancialCostScope.EffectiveCardCost(connection, tx, subject, Convert.ToInt64(c.Rows(0).Item("CurrentBranchID"), Globalization.CultureInfo.InvariantCulture))
@@ -70,12 +70,12 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
             Dim canSeeCosts = SilaPermissionEvaluator.EvaluateLegacyPermissionFor(subject, "ShowHideTreeCost", False).ExecuteAllowed
             ' Hidden cost centres count only for users with ShowHideTreeCost; a deleted or missing
             ' one refuses the read.
-            If Convert.ToInt32(SilaStoreRepository.Scalar(connection, tx, "SELECT COUNT(*) FROM dbo.TblTreeCost WHERE TreeCostID=@cost AND ISNULL(Del,0)=0 AND (@hidden=1 OR ISNULL(HideTreeCost,0)=0)", "@cost", costID.Value, "@hidden", canSeeCosts), Globalization.CultureInfo.InvariantCulture) <> 1 Then Throw New UnauthorizedAccessException("مركز التكلفة غير متاح.")
+            If Convert.ToInt32(VelratoStoreRepository.Scalar(connection, tx, "SELECT COUNT(*) FROM dbo.TblTreeCost WHERE TreeCostID=@cost AND ISNULL(Del,0)=0 AND (@hidden=1 OR ISNULL(HideTreeCost,0)=0)", "@cost", costID.Value, "@hidden", canSeeCosts), Globalization.CultureInfo.InvariantCulture) <> 1 Then Throw New UnauthorizedAccessException("مركز التكلفة غير متاح.")
         End If
         ' Any explicit currency needs the currency feature license row; 0 means the company
         ' currency and needs no license.
-        If currencyID > 0 AndAlso Convert.ToInt32(SilaStoreRepository.Scalar(connection, tx, "SELECT COUNT(*) FROM sila_web.FeatureLicense WHERE Feature=N'currency' AND Available=1"), Globalization.CultureInfo.InvariantCulture) <> 1 Then Throw New UnauthorizedAccessException("تعدد العملات غير متاح.")
-        Dim currency = SilaStoreRepository.Table(connection, tx, "SELECT CurrName FROM dbo.TblCurrency WHERE CurrID=@c", "@c", If(currencyID = 0, companyCurrencyID, currencyID))
+        If currencyID > 0 AndAlso Convert.ToInt32(VelratoStoreRepository.Scalar(connection, tx, "SELECT COUNT(*) FROM sila_web.FeatureLicense WHERE Feature=N'currency' AND Available=1"), Globalization.CultureInfo.InvariantCulture) <> 1 Then Throw New UnauthorizedAccessException("تعدد العملات غير متاح.")
+        Dim currency = VelratoStoreRepository.Table(connection, tx, "SELECT CurrName FROM dbo.TblCurrency WHERE CurrID=@c", "@c", If(currencyID = 0, companyCurrencyID, currencyID))
         If currency.Rows.Count <> 1 Then Throw New ArgumentException("العملة غير موجودة.")
         Dim req As New SilaScopedAccountBalanceRequest(source, actor, Convert.ToInt64(c.Rows(0).Item("CurrentBranchID"), Globalization.CultureInfo.InvariantCulture),
             Convert.ToInt64(c.Rows(0).Item("EffectiveBranchID"), Globalization.CultureInfo.InvariantCulture), gen, sessionID.ToString(), treeID,
@@ -97,7 +97,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
         If req.Scope.PrivacyEnabled Then Throw New InvalidOperationException("الكشف الكامل للمستندات المصنفة يحتاج موفر القراءة المصرح؛ لم تعرض أرصدة جزئية.")
         ' The anchor row is the selected account itself, so a deleted or missing account yields no
         ' rows at all. HOLDLOCK keeps the subtree fixed while the movements are read.
-        Dim accounts = SilaStoreRepository.Table(connection, tx, "WITH selected AS(SELECT TreeID,TreeNum,TreeName,HideTree FROM dbo.TblTree WITH(HOLDLOCK) WHERE TreeID=@tree AND ISNULL(Del,0)=0 UNION ALL SELECT t.TreeID,t.TreeNum,t.TreeName,t.HideTree FROM dbo.TblTree t WITH(HOLDLOCK) JOIN selected p ON t.TreeParentID=p.TreeID WHERE ISNULL(t.Del,0)=0) SELECT * FROM selected OPTION(MAXRECURSION 100)", "@tree", treeID)
+        Dim accounts = VelratoStoreRepository.Table(connection, tx, "WITH selected AS(SELECT TreeID,TreeNum,TreeName,HideTree FROM dbo.TblTree WITH(HOLDLOCK) WHERE TreeID=@tree AND ISNULL(Del,0)=0 UNION ALL SELECT t.TreeID,t.TreeNum,t.TreeName,t.HideTree FROM dbo.TblTree t WITH(HOLDLOCK) JOIN selected p ON t.TreeParentID=p.TreeID WHERE ISNULL(t.Del,0)=0) SELECT * FROM selected OPTION(MAXRECURSION 100)", "@tree", treeID)
         ' An empty subtree or more than 10000 accounts is refused instead of being read in part.
         If accounts.Rows.Count = 0 OrElse accounts.Rows.Count > 10000 Then Throw New InvalidOperationException("نطاق الحساب فارغ أو أكبر من حد القراءة الكاملة.")
         ' One hidden account anywhere in the subtree refuses the whole statement for users without
@@ -199,7 +199,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
         If accessAllowed Then Return SilaAccountStatementSelectionPolicy.CanChooseGeneral(False, True, True, False)
         ' OBJECT_ID guards with sp_executesql keep the query from failing on databases without the
         ' shortcut tables; a missing table counts as no shortcut.
-        Dim userShortcut = SilaStoreRepository.Scalar(connection, tx,
+        Dim userShortcut = VelratoStoreRepository.Scalar(connection, tx,
             "DECLARE @allowed bit=0; " &
             "IF OBJECT_ID(N'dbo.TblWorkspaceShortcut',N'U') IS NOT NULL " &
             "EXEC sys.sp_executesql N'SELECT @a=1 WHERE EXISTS(SELECT 1 FROM dbo.TblWorkspaceShortcut WHERE UserNo=@u AND ISNULL(Del,0)<>1 " &

@@ -36,10 +36,10 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                 connection.Open()
                 ' This must run before the transaction and the sila_web queries on this
                 ' connection, because those queries are read under this session key.
-                SilaStoreRepository.Exec(connection, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s,@read_only=1",
+                VelratoStoreRepository.Exec(connection, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s,@read_only=1",
                                          "@s", sessionID.ToString())
                 Using transaction As SqlClient.SqlTransaction = connection.BeginTransaction(IsolationLevel.Serializable)
-                    Dim context = SilaStoreRepository.Table(connection, transaction,
+                    Dim context = VelratoStoreRepository.Table(connection, transaction,
                                                             "SELECT c.UserNo,d.CurrentBranchID,s.EffectiveBranchID,p.CurrID " &
                                                             "FROM sila_web.v1_ctx() c CROSS APPLY sila_web.v1_core_dimension_context(c.SessionID) d " &
                                                             "CROSS APPLY sila_web.v1_fn_financial_branch_selection(@branch) s " &
@@ -114,7 +114,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                         Dim canSeeHiddenCostCenter = SilaPermissionEvaluator.EvaluateLegacyPermissionFor(subject, "ShowHideTreeCost", False).ExecuteAllowed
                         ' The cost center must exist once and not be deleted. A hidden one
                         ' counts only with ShowHideTreeCost.
-                        If Convert.ToInt32(SilaStoreRepository.Scalar(
+                        If Convert.ToInt32(VelratoStoreRepository.Scalar(
                             connection, transaction,
                             "SELECT COUNT(*) FROM dbo.TblTreeCost WHERE TreeCostID=@cost AND ISNULL(Del,0)=0 " &
                             "AND (@hidden=1 OR ISNULL(HideTreeCost,0)=0)",
@@ -123,7 +123,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                         End If
                     End If
                     If selectedProjectID IsNot Nothing AndAlso
-                       Convert.ToInt32(SilaStoreRepository.Scalar(
+                       Convert.ToInt32(VelratoStoreRepository.Scalar(
                            connection, transaction,
                            "SELECT COUNT(*) FROM dbo.TblProject WHERE ProjectID=@project AND ISNULL(Del,0)=0",
                            "@project", selectedProjectID.Value), CultureInfo.InvariantCulture) <> 1 Then
@@ -135,7 +135,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                     ' CurrencyAccess is False.
                     Dim selectedCurrencyID = If(selectedCurrency = 0, baseCurrencyID, selectedCurrency)
                     If selectedCurrencyID <> baseCurrencyID Then
-                        Dim settings = SilaStoreRepository.Table(
+                        Dim settings = VelratoStoreRepository.Table(
                             connection, transaction,
                             "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 " &
                             "ORDER BY IDNumber")
@@ -157,7 +157,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                             End If
                         End Using
                     End If
-                    Dim currencyTable = SilaStoreRepository.Table(
+                    Dim currencyTable = VelratoStoreRepository.Table(
                         connection, transaction,
                         "SELECT CurrName FROM dbo.TblCurrency WHERE CurrID=@currency AND ISNULL(Del,0)=0",
                         "@currency", selectedCurrencyID)
@@ -223,7 +223,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
     Private Shared Function WebSessionFullyCleared(ByVal connection As SqlClient.SqlConnection,
                                                   ByVal transaction As SqlClient.SqlTransaction,
                                                   ByVal sessionID As Guid, ByVal actor As Long) As Boolean
-        Return Convert.ToInt32(SilaStoreRepository.Scalar(
+        Return Convert.ToInt32(VelratoStoreRepository.Scalar(
             connection, transaction,
             "SELECT COUNT(*) FROM dbo.TblDocumentClassificationSession WHERE SessionID=@s AND UserNo=@u AND Del=0 " &
             "AND PermissionGeneration<>N'INVALID' AND ExpiresUtc>SYSUTCDATETIME() AND MaxLevel>=2",
@@ -240,7 +240,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
             Dim builder As New SqlClient.SqlConnectionStringBuilder(request.Source) With {.Pooling = False}
             Using connection As New SqlClient.SqlConnection(builder.ConnectionString)
                 connection.Open()
-                SilaStoreRepository.Exec(connection, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s,@read_only=1",
+                VelratoStoreRepository.Exec(connection, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s,@read_only=1",
                                          "@s", request.WebSessionID.ToString())
                 Dim userRow = SilaPermissionDiagnostics.LoadLegacyRow(request.Actor, request.Source)
                 Dim generation = SilaPermissionEvaluator.GenerationForReader(request.Source, request.Actor)
@@ -267,7 +267,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                 If request.CostCenterID IsNot Nothing AndAlso request.CostCenterID.Value > 0 Then
                     Dim canSeeHiddenCostCenter = SilaPermissionEvaluator.EvaluateLegacyPermissionFor(subject, "ShowHideTreeCost",
                                                                                                      False).ExecuteAllowed
-                    If Convert.ToInt32(SilaStoreRepository.Scalar(
+                    If Convert.ToInt32(VelratoStoreRepository.Scalar(
                            connection, Nothing,
                            "SELECT COUNT(*) FROM dbo.TblTreeCost WHERE TreeCostID=@cost AND ISNULL(Del,0)=0 " &
                            "AND (@hidden=1 OR ISNULL(HideTreeCost,0)=0)",
@@ -275,7 +275,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                            CultureInfo.InvariantCulture) <> 1 Then Return False
                 End If
                 If request.CurrencyID <> request.BaseCurrencyID Then
-                    Dim settings = SilaStoreRepository.Table(
+                    Dim settings = VelratoStoreRepository.Table(
                         connection, Nothing,
                         "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 " &
                         "ORDER BY IDNumber")
@@ -295,7 +295,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                 ' request's branch, the capability must still be allowed, and the base
                 ' currency must still be the program-setting currency. For customer debts, the
                 ' root must equal TreeID_Customer of the first TblTreeStatic row.
-                Return Convert.ToInt32(SilaStoreRepository.Scalar(
+                Return Convert.ToInt32(VelratoStoreRepository.Scalar(
                     connection, Nothing,
                     "SELECT COUNT(*) FROM sila_web.v1_ctx() c " &
                     "CROSS APPLY sila_web.v1_fn_financial_branch_selection(@b) s " &

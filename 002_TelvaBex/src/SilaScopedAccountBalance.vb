@@ -18,7 +18,7 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
         Dim result As SilaWebNativeStatement
         Using connection = New SqlConnection(builder.ConnectionString)
             connection.Open()
-            SilaStoreRepository.Exec(connection, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s,@read_only=1", "@s", sessionID.ToString())
+            VelratoStoreRepository.Exec(connection, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s,@read_only=1", "@s", sessionID.ToString())
             ' Serializable isolation plus HOLDLOCK keeps the rows that were read stable until
             ' commit.
             Using tx = connection.BeginTransaction(IsolationLevel.Serializable)
@@ -41,11 +41,11 @@ Partial Public NotInheritable Class SilaScopedAccountBalance
                 ' Only the distinct IDs are counted. For AccountIDs {5,5,9}, both 5 and 9 must
                 ' still be undeleted and, unless hidden accounts are allowed, not hidden. IDs are
                 ' Long values formatted with the invariant culture.
-                If Convert.ToInt32(SilaStoreRepository.Scalar(connection, Nothing, "SELECT COUNT(*) FROM dbo.TblTree WHERE TreeID IN(" & ids & ") AND ISNULL(Del,0)=0" & If(result.CanSeeHidden, "", " AND ISNULL(HideTree,0)=0"), Array.Empty(Of Object)()), Globalization.CultureInfo.InvariantCulture) <> result.AccountIDs.Distinct().Count() Then Return False
+                If Convert.ToInt32(VelratoStoreRepository.Scalar(connection, Nothing, "SELECT COUNT(*) FROM dbo.TblTree WHERE TreeID IN(" & ids & ") AND ISNULL(Del,0)=0" & If(result.CanSeeHidden, "", " AND ISNULL(HideTree,0)=0"), Array.Empty(Of Object)()), Globalization.CultureInfo.InvariantCulture) <> result.AccountIDs.Distinct().Count() Then Return False
                 ' The check needs exactly one available currency license row; zero rows or
                 ' duplicate rows both fail. When no currency is selected (0), the check is
                 ' skipped.
-                If result.SelectedCurrency > 0L AndAlso Convert.ToInt32(SilaStoreRepository.Scalar(connection, Nothing, "SELECT COUNT(*) FROM sila_web.FeatureLicense WHERE Feature=N'currency' AND Available=1", Array.Empty(Of Object)()), Globalization.CultureInfo.InvariantCulture) <> 1 Then Return False
+                If result.SelectedCurrency > 0L AndAlso Convert.ToInt32(VelratoStoreRepository.Scalar(connection, Nothing, "SELECT COUNT(*) FROM sila_web.FeatureLicense WHERE Feature=N'currency' AND Available=1", Array.Empty(Of Object)()), Globalization.CultureInfo.InvariantCulture) <> 1 Then Return False
             End Using
             Return True
         Catch

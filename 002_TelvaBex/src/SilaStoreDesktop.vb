@@ -7,13 +7,13 @@ Public NotInheritable Class SilaStoreDesktop
     ''' translates.
     ''' </summary>
     Private Shared ReadOnly codeNames As New Dictionary(Of String, String)() From {{"account", "حساب عميل"}, {"group", "مجموعة عملاء"}, {"pending", "بانتظار المعالجة"}, {"processing", "تم الاستلام"}, {"pending_review", "تحت المراجعة"}, {"imported", "مبدئية"}, {"approved", "تم الاعتماد"}, {"confirmed", "مؤكد"}, {"delivered", "تم التسليم"}, {"cancelled", "ملغى"}, {"failed", "متعثر"}, {"paused", "متوقف"}}
-    Public Shared Function Repository() As SilaStoreRepository
+    Public Shared Function Repository() As VelratoStoreRepository
         SilaStoreAvailability.RequireAvailable()
         ' The connection string and user number are captured once here. The check below compares
         ' them on each call, so a repository outlives neither a company switch nor a user switch.
         ' It throws instead of running against the other company or user.
         Dim company = TelvaBexModule.OBJ.SQLconn.ConnectionString, user = SilaWorkspaceAuthorizationService.CurrentUserNumber()
-        Return New SilaStoreRepository(company, user, Sub()
+        Return New VelratoStoreRepository(company, user, Sub()
                                                           If user <> SilaWorkspaceAuthorizationService.CurrentUserNumber() OrElse company <> TelvaBexModule.OBJ.SQLconn.ConnectionString Then Throw New InvalidOperationException("تغيرت الشركة أو المستخدم؛ أعد فتح الشاشة")
                                                       End Sub)
     End Function
@@ -38,7 +38,7 @@ Public NotInheritable Class SilaStoreDesktop
     Public Shared Function Prices(ByVal inherit As Boolean) As SilaStoreChoice
         Return New SilaStorePriceChoice(inherit)
     End Function
-    Public Shared Function Lookup(ByVal repo As SilaStoreRepository, ByVal sql As String) As SilaStoreChoice
+    Public Shared Function Lookup(ByVal repo As VelratoStoreRepository, ByVal sql As String) As SilaStoreChoice
         Dim c As New SilaStoreChoice()
         For Each row As Data.DataRow In repo.Read(sql).Rows
             ' Image index 5 is "document" in SilaStoreChoice's icon list. The query must return
@@ -84,7 +84,7 @@ Public NotInheritable Class SilaStoreDesktop
                                                      End If
                                                  End Sub
     End Sub
-    Public Shared Function ApproveFromDesktop(ByVal owner As Windows.Forms.Form, ByVal repo As SilaStoreRepository, ByVal id As Guid, ByVal acceptPrice As Boolean) As VelratoInvoiceEntrySaveResult
+    Public Shared Function ApproveFromDesktop(ByVal owner As Windows.Forms.Form, ByVal repo As VelratoStoreRepository, ByVal id As Guid, ByVal acceptPrice As Boolean) As VelratoInvoiceEntrySaveResult
         ' A negative shift means no financial shift was chosen. The approval is refused before any
         ' order is touched.
         Dim shift = SilaShiftService.EnsureFinancialShift(owner) : If shift < 0 Then Throw New InvalidOperationException("لم يتم تحديد وردية للاعتماد")
@@ -93,19 +93,19 @@ Public NotInheritable Class SilaStoreDesktop
     Public Shared Sub QuickStart(ByVal owner As Windows.Forms.Form)
         FrmStoreGuide.Run(owner)
     End Sub
-    Public Shared Sub Images(ByVal owner As Windows.Forms.Form, ByVal repo As SilaStoreRepository, ByVal item As Long)
+    Public Shared Sub Images(ByVal owner As Windows.Forms.Form, ByVal repo As VelratoStoreRepository, ByVal item As Long)
         FrmStoreImages.Run(owner, repo, item)
     End Sub
-    Public Shared Sub Orders(ByVal owner As Windows.Forms.Form, ByVal repo As SilaStoreRepository)
+    Public Shared Sub Orders(ByVal owner As Windows.Forms.Form, ByVal repo As VelratoStoreRepository)
         FrmStoreOrders.Run(owner, repo)
     End Sub
-    Public Shared Sub AccountPrice(ByVal owner As Windows.Forms.Form, ByVal repo As SilaStoreRepository, ByVal accountID As Long)
+    Public Shared Sub AccountPrice(ByVal owner As Windows.Forms.Form, ByVal repo As VelratoStoreRepository, ByVal accountID As Long)
         FrmStoreAccountPrice.Run(owner, repo, accountID)
     End Sub
-    Public Shared Sub Policies(ByVal owner As Windows.Forms.Form, ByVal repo As SilaStoreRepository, Optional ByVal accountID As Long = 0)
+    Public Shared Sub Policies(ByVal owner As Windows.Forms.Form, ByVal repo As VelratoStoreRepository, Optional ByVal accountID As Long = 0)
         FrmStorePolicies.Run(owner, repo, accountID)
     End Sub
-    Public Shared Sub Bulk(ByVal owner As Windows.Forms.Form, ByVal repo As SilaStoreRepository)
+    Public Shared Sub Bulk(ByVal owner As Windows.Forms.Form, ByVal repo As VelratoStoreRepository)
         FrmStoreBulk.Run(owner, repo)
     End Sub
 End Class

@@ -29,12 +29,12 @@ Public NotInheritable Class SilaStoreDiagnostics
     End Function
 
     ''' <summary>فحص شامل لكل بنود الربط.</summary>
-    Public Shared Function Collect(repo As SilaStoreRepository) As List(Of SilaStoreCheck)
+    Public Shared Function Collect(repo As VelratoStoreRepository) As List(Of SilaStoreCheck)
         Dim list As New List(Of SilaStoreCheck)
 
         Using cn = repo.Open()
 
-            If Not SilaStoreRepository.Ready(cn) Then
+            If Not VelratoStoreRepository.Ready(cn) Then
                 Add(list, "التهيئة", "مخطط التكامل", "error",
                     "لم يُهيأ المتجر لهذه الشركة.", "اضغط «تهيئة المتجر».")
                 ' Without the schema only this single item is returned, and the settings row is
@@ -42,16 +42,16 @@ Public NotInheritable Class SilaStoreDiagnostics
                 Return list
             End If
 
-            Dim v2 = SilaStoreRepository.HasV2(cn, Nothing)
+            Dim v2 = VelratoStoreRepository.HasV2(cn, Nothing)
             ' This expects the single settings row with Id 1. Rows(0) throws if it is absent.
-            Dim row = SilaStoreRepository.Table(cn, Nothing, "SELECT * FROM sila_store.Settings WHERE Id=1").Rows(0)
+            Dim row = VelratoStoreRepository.Table(cn, Nothing, "SELECT * FROM sila_store.Settings WHERE Id=1").Rows(0)
 
             Add(list, "التهيئة", "مخطط التكامل",
                 If(v2, "ok", "warn"),
                 If(v2, "مثبت ومحدث.", "مثبت لكن ينقصه تحديث هذا الإصدار."),
                 If(v2, "", "من «المزيد» اختر «تحديث مخطط التكامل»."))
 
-            Dim contract = SilaStoreRepository.ContractCurrent(cn, Nothing)
+            Dim contract = VelratoStoreRepository.ContractCurrent(cn, Nothing)
             Add(list, "التهيئة", "توافق واجهات المتجر",
                 If(contract, "ok", "error"),
                 If(contract, "واجهات الطلب وقراءة الفئات متوافقة مع برنامج المتجر.",
@@ -61,8 +61,8 @@ Public NotInheritable Class SilaStoreDiagnostics
             ' حضور عامل الربط: على الجهاز الرئيسي فقط يسجل دورته (وقت + رسالة)،
             ' وعلى باقي الأجهزة يُعرف الجهاز الرئيسي أو آخر دورة وآخر جهاز شغّله.
             Dim isMain = My.Settings.IsMainServer
-            Dim lastCycle = SilaStoreRepository.Column(Of Date)(row, "LastWorkerUtc", Date.MinValue)
-            Dim lastMachine = SilaStoreRepository.Column(Of String)(row, "LastWorkerMachine", "")
+            Dim lastCycle = VelratoStoreRepository.Column(Of Date)(row, "LastWorkerUtc", Date.MinValue)
+            Dim lastMachine = VelratoStoreRepository.Column(Of String)(row, "LastWorkerMachine", "")
             ' A value of -1 means no cycle was ever recorded. The stored time is treated as UTC
             ' whatever its Kind. Example: a cycle 30 s ago is ok, while one 600 s ago is an error
             ' reading "10 دقيقة".
@@ -92,16 +92,16 @@ Public NotInheritable Class SilaStoreDiagnostics
             End If
 
             ' حلقة التهيئة
-            Dim storeOk = Convert.ToInt32(SilaStoreRepository.Scalar(cn, Nothing,
+            Dim storeOk = Convert.ToInt32(VelratoStoreRepository.Scalar(cn, Nothing,
                 "SELECT COUNT(*) FROM dbo.TblStore WHERE StoreID=@id",
-                "@id", SilaStoreRepository.Column(Of Long)(row, "StoreID", 0L))) = 1
+                "@id", VelratoStoreRepository.Column(Of Long)(row, "StoreID", 0L))) = 1
             Add(list, "التهيئة", "مخزن المتجر",
                 If(storeOk, "ok", "error"), If(storeOk, "محدد.", "غير محدد."),
                 If(storeOk, "", "الخطوة 1 في «تهيئة المتجر»."))
 
-            Dim prelim = SilaStoreRepository.Table(cn, Nothing,
+            Dim prelim = VelratoStoreRepository.Table(cn, Nothing,
                 "SELECT SheetName,TblNoName FROM dbo.TblSheet WHERE SheetID=@id AND DocumentType=5 AND ISNULL(Del,0)=0",
-                "@id", SilaStoreRepository.Column(Of Long)(row, "PreliminarySheetID", 0L))
+                "@id", VelratoStoreRepository.Column(Of Long)(row, "PreliminarySheetID", 0L))
             ' Zero matches and more than one match are both reported as not set. The sheet must be
             ' of type 5 and not deleted.
             If prelim.Rows.Count <> 1 Then
@@ -113,7 +113,7 @@ Public NotInheritable Class SilaStoreDiagnostics
                 ' digits or underscores. It returns NULL when the table is missing, which fails
                 ' the check.
                 Dim tableOk = tblNo <> "" AndAlso Regex.IsMatch(tblNo, "^Tbl[A-Za-z0-9_]+$") AndAlso
-                              Not IsDBNull(SilaStoreRepository.Scalar(cn, Nothing,
+                              Not IsDBNull(VelratoStoreRepository.Scalar(cn, Nothing,
                                   "SELECT OBJECT_ID(@t)", "@t", "dbo." & tblNo))
                 Add(list, "التهيئة", "دفتر المبدئيات", If(tableOk, "ok", "error"),
                     Convert.ToString(prelim.Rows(0)!SheetName) & If(tableOk, "", " — جدول ترقيمه غير موجود."),
@@ -122,17 +122,17 @@ Public NotInheritable Class SilaStoreDiagnostics
 
             ' A missing or deleted sheet gives Nothing or DBNull, which converts to "" and reports
             ' an error.
-            Dim sales = Convert.ToString(SilaStoreRepository.Scalar(cn, Nothing,
+            Dim sales = Convert.ToString(VelratoStoreRepository.Scalar(cn, Nothing,
                 "SELECT SheetName FROM dbo.TblSheet WHERE SheetID=@id AND DocumentType=1 AND ISNULL(Del,0)=0",
-                "@id", SilaStoreRepository.Column(Of Long)(row, "SalesSheetID", 0L)))
+                "@id", VelratoStoreRepository.Column(Of Long)(row, "SalesSheetID", 0L)))
             Add(list, "التهيئة", "دفتر المبيعات", If(sales <> "", "ok", "error"),
                 If(sales <> "", sales, "غير محدد."),
                 If(sales <> "", "", "الخطوة 1: اختر دفتر المبيعات النهائية."))
 
-            Dim guest = SilaStoreRepository.Column(Of Long)(row, "GuestAccountID", 0L)
+            Dim guest = VelratoStoreRepository.Column(Of Long)(row, "GuestAccountID", 0L)
             ' A valid guest account is not deleted and has no live child accounts. Deleted
             ' children do not stop an account from counting as a leaf.
-            Dim guestOk = Convert.ToInt32(SilaStoreRepository.Scalar(cn, Nothing,
+            Dim guestOk = Convert.ToInt32(VelratoStoreRepository.Scalar(cn, Nothing,
                 "SELECT COUNT(*) FROM dbo.TblTree t WHERE TreeID=@id AND ISNULL(Del,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree x WHERE x.TreeParentID=t.TreeID AND ISNULL(x.Del,0)=0)",
                 "@id", guest)) = 1
             Add(list, "التهيئة", "حساب ضيف المتجر",
@@ -151,7 +151,7 @@ Public NotInheritable Class SilaStoreDiagnostics
                 Else
                     ' Only InvalidOperationException is turned into a shown message. Any other
                     ' exception escapes Collect.
-                    SilaStoreProtocol.Endpoint(uri, SilaStoreRepository.AllowLocalHttp(row))
+                    SilaStoreProtocol.Endpoint(uri, VelratoStoreRepository.AllowLocalHttp(row))
                 End If
             Catch ex As InvalidOperationException
                 signKey = ex.Message
@@ -161,7 +161,7 @@ Public NotInheritable Class SilaStoreDiagnostics
                 If(signKey Is Nothing, "", "الخطوة 2: اكتب نطاق متجرك أو الصق صفحة الموصل."))
             ' This is added on top of the address item, only when local HTTP is allowed and the
             ' address really uses http.
-            If SilaStoreRepository.AllowLocalHttp(row) AndAlso uri.StartsWith("http://", StringComparison.OrdinalIgnoreCase) Then
+            If VelratoStoreRepository.AllowLocalHttp(row) AndAlso uri.StartsWith("http://", StringComparison.OrdinalIgnoreCase) Then
                 Add(list, "الربط", "تشفير الاتصال", "warn",
                     "رابط تجريبي محلي بلا تشفير (http على هذا الجهاز).",
                     "للتشغيل الحقيقي استعمل رابط https من المتجر.")
@@ -171,7 +171,7 @@ Public NotInheritable Class SilaStoreDiagnostics
             ' A default of 255 stands for "unknown" when the column is absent or null. Only 1 and
             ' 0 describe the worker machine. Any other value falls back to checking whether the
             ' key exists on this machine.
-            Dim worker = SilaStoreRepository.Column(Of Byte)(row, "WorkerSecretState", 255)
+            Dim worker = VelratoStoreRepository.Column(Of Byte)(row, "WorkerSecretState", 255)
             If worker = 1 Then
                 Add(list, "الربط", "مفتاح التوقيع", "ok",
                     "محفوظ على جهاز عامل الربط" & If(lastMachine <> "", " (" & lastMachine & ")", "") & ".", "")
@@ -187,8 +187,8 @@ Public NotInheritable Class SilaStoreDiagnostics
 
             ' نتيجة آخر اتصال حقيقي بالمتجر.
             If v2 Then
-                Dim testCode = SilaStoreRepository.Column(Of String)(row, "LastHttpTestCode", "")
-                Dim testAt = SilaStoreRepository.Column(Of Date)(row, "LastHttpTestUtc", Date.MinValue)
+                Dim testCode = VelratoStoreRepository.Column(Of String)(row, "LastHttpTestCode", "")
+                Dim testAt = VelratoStoreRepository.Column(Of Date)(row, "LastHttpTestUtc", Date.MinValue)
                 If testCode = "" Then
                     Add(list, "الربط", "اختبار الاتصال", "warn",
                         "لم يُجرَّب الاتصال الحقيقي بالمتجر بعد.", "اضغط «اختبار الاتصال».")
@@ -197,15 +197,15 @@ Public NotInheritable Class SilaStoreDiagnostics
                     ' error, including ones that are not HTTP statuses.
                     Dim done = {"HTTP_422", "HTTP_400", "HTTP_200", "HTTP_202"}.Contains(testCode)
                     Add(list, "الربط", "اختبار الاتصال", If(done, "ok", "error"),
-                        SilaStoreRepository.Column(Of String)(row, "LastHttpTestResult", testCode) &
+                        VelratoStoreRepository.Column(Of String)(row, "LastHttpTestResult", testCode) &
                         " (" & LocalTime(testAt) & ")",
                         If(done, "", "صحح السبب ثم أعد الاختبار."))
                 End If
             End If
 
             ' الإشعارات
-            Dim paused = SilaStoreRepository.Column(Of String)(row, "PausedCode", "")
-            Dim lastSent = SilaStoreRepository.Scalar(cn, Nothing,
+            Dim paused = VelratoStoreRepository.Column(Of String)(row, "PausedCode", "")
+            Dim lastSent = VelratoStoreRepository.Scalar(cn, Nothing,
                 "SELECT MAX(DeliveredAt) FROM sila_store.Outbox")
             ' A paused code outranks any delivery history. Once sending is paused, the item is an
             ' error even if earlier notifications arrived.
@@ -217,7 +217,7 @@ Public NotInheritable Class SilaStoreDiagnostics
                 Add(list, "الربط", "إرسال الإشعارات", "ok",
                     "آخر إشعار وصل للمتجر: " & LocalTime(Convert.ToDateTime(lastSent)) & ".", "")
             Else
-                Dim code = SilaStoreRepository.Column(Of String)(row, "LastHttpCode", "")
+                Dim code = VelratoStoreRepository.Column(Of String)(row, "LastHttpCode", "")
                 ' With no response code yet this is only info. Once some response has been
                 ' recorded but nothing has been delivered, it becomes a warning.
                 Add(list, "الربط", "إرسال الإشعارات", If(code = "", "info", "warn"),
@@ -264,7 +264,7 @@ Public NotInheritable Class SilaStoreDiagnostics
                    "تحقق من تفعيل TCP/IP ومن المنفذ في SQL Server Configuration Manager."))
 
             ' البيانات
-            Dim data = SilaStoreRepository.Table(cn, Nothing,
+            Dim data = VelratoStoreRepository.Table(cn, Nothing,
                 "SELECT (SELECT COUNT(*) FROM sila_store.v1_products WHERE Published=1) Published," &
                 "(SELECT COUNT(*) FROM sila_store.v1_products WHERE Published=1 AND GuestPrice IS NULL) NoPrice," &
                 "(SELECT COUNT(*) FROM sila_store.Product p WHERE p.Published=1 AND NOT EXISTS(SELECT 1 FROM sila_store.Image i WHERE i.ItemID=p.ItemID AND i.Published=1)) NoImage," &
@@ -291,7 +291,7 @@ Public NotInheritable Class SilaStoreDiagnostics
                 If(inFailed + outFailed > 0, "راجع «طلبات المتجر» والسجل ثم «إعادة محاولة المتعثر».", ""))
 
             ' الجهاز: فرق الساعة يجعل المتجر يرفض الإشعار (النافذة خمس دقائق)
-            Dim dbNow = Convert.ToDateTime(SilaStoreRepository.Scalar(cn, Nothing, "SELECT SYSUTCDATETIME()"))
+            Dim dbNow = Convert.ToDateTime(VelratoStoreRepository.Scalar(cn, Nothing, "SELECT SYSUTCDATETIME()"))
             Dim drift = Math.Abs((Date.UtcNow - dbNow).TotalSeconds)
             Add(list, "الجهاز", "ساعة الجهاز",
                 If(drift > 120, "warn", "ok"),
@@ -316,18 +316,18 @@ Public NotInheritable Class SilaStoreDiagnostics
     ''' هل هُيّئ المتجر بنجاح؟ المعيار المختصر: لا خطوة ناقصة
     ''' توقف التفعيل، والتفعيل مُطبَّق فعلاً في قاعدة البيانات.
     ''' </summary>
-    Public Shared Function IsSetupComplete(repo As SilaStoreRepository) As Boolean
+    Public Shared Function IsSetupComplete(repo As VelratoStoreRepository) As Boolean
         Using cn = repo.Open()
-            If Not SilaStoreRepository.Ready(cn) Then Return False
+            If Not VelratoStoreRepository.Ready(cn) Then Return False
             ' A non-null blocker means a required step is still missing. Enabled must also be true
             ' in the database.
-            If SilaStoreRepository.FirstEnableBlocker(cn, Nothing) IsNot Nothing Then Return False
-            Return CBool(SilaStoreRepository.Scalar(cn, Nothing, "SELECT Enabled FROM sila_store.Settings WHERE Id=1"))
+            If VelratoStoreRepository.FirstEnableBlocker(cn, Nothing) IsNot Nothing Then Return False
+            Return CBool(VelratoStoreRepository.Scalar(cn, Nothing, "SELECT Enabled FROM sila_store.Settings WHERE Id=1"))
         End Using
     End Function
 
     ''' <summary>سطر حالة واحد: أول خطأ، وإلا أول تنبيه، وإلا أن الربط جاهز.</summary>
-    Public Shared Function Summary(repo As SilaStoreRepository) As String
+    Public Shared Function Summary(repo As VelratoStoreRepository) As String
         ' This runs the full Collect, with its own connection and every query, each time a status
         ' line is needed.
         Dim checks = Collect(repo)
@@ -368,7 +368,7 @@ Public NotInheritable Class SilaStoreDiagnostics
     ''' <summary>
     ''' يحفظ نتيجة اختبار الاتصال بالمتجر، ويُسجَّل رمزها في سجل العمليات.
     ''' </summary>
-    Public Shared Sub RecordTest(repo As SilaStoreRepository, outcome As VelratoStoreConnectionTest.Outcome)
+    Public Shared Sub RecordTest(repo As VelratoStoreRepository, outcome As VelratoStoreConnectionTest.Outcome)
         ' A missing result is recorded under the code invalid_input.
         Dim code = If(outcome.Result Is Nothing, "invalid_input", outcome.Result.Code)
         Using cn = repo.Open()
@@ -376,23 +376,23 @@ Public NotInheritable Class SilaStoreDiagnostics
             repo.Demand(cn, Nothing, "ChStoreSettings")
             ' The test columns exist only after the schema update. The log entry is written either
             ' way.
-            If SilaStoreRepository.HasV2(cn, Nothing) Then
-                SilaStoreRepository.Exec(cn, Nothing,
+            If VelratoStoreRepository.HasV2(cn, Nothing) Then
+                VelratoStoreRepository.Exec(cn, Nothing,
                     "UPDATE sila_store.Settings SET LastHttpTestUtc=SYSUTCDATETIME(),LastHttpTestCode=@c,LastHttpTestResult=@r,LastHttpTestMachine=@m WHERE Id=1",
                     "@c", code, "@r", If(outcome.Message.Length > 400, outcome.Message.Substring(0, 400), outcome.Message),
                     "@m", Environment.MachineName)
             End If
-            SilaStoreRepository.LogTo(cn, Nothing, If(outcome.Success, "info", "warn"),
+            VelratoStoreRepository.LogTo(cn, Nothing, If(outcome.Success, "info", "warn"),
                 "test", code, outcome.Message, Nothing, repo.Actor)
         End Using
     End Sub
 
     ''' <summary>يقرأ آخر أحداث السجل لعرضها في اللوحة، أو جدولاً فارغاً بالأعمدة نفسها إن لم يكن المخطط محدثاً.</summary>
-    Public Shared Function ReadLog(repo As SilaStoreRepository, Optional take As Integer = 500) As DataTable
+    Public Shared Function ReadLog(repo As VelratoStoreRepository, Optional take As Integer = 500) As DataTable
         Using cn = repo.Open()
             ' The empty table has the same column names (typed String) as the real query, so the
             ' display can bind either one.
-            If Not SilaStoreRepository.Ready(cn) OrElse Not SilaStoreRepository.HasV2(cn, Nothing) Then
+            If Not VelratoStoreRepository.Ready(cn) OrElse Not VelratoStoreRepository.HasV2(cn, Nothing) Then
                 Dim empty As New DataTable()
                 For Each c In {"AtUtc", "Level", "Source", "Code", "Message", "Machine"}
                     empty.Columns.Add(c)
@@ -400,7 +400,7 @@ Public NotInheritable Class SilaStoreDiagnostics
                 Return empty
             End If
             ' Newest entries come first, ordered by LogID, capped at take rows.
-            Return SilaStoreRepository.Table(cn, Nothing,
+            Return VelratoStoreRepository.Table(cn, Nothing,
                 "SELECT TOP(@n) AtUtc,Level,Source,Code,Message,Machine FROM sila_store.Log ORDER BY LogID DESC",
                 "@n", take)
         End Using

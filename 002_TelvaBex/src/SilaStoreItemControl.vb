@@ -4,7 +4,7 @@
 Partial Public Class SilaStoreItemControl
     Inherits System.Windows.Forms.UserControl
 
-    Private ReadOnly repo As SilaStoreRepository
+    Private ReadOnly repo As VelratoStoreRepository
     Private item As Long
     Private version As Byte()
     Private loading As Boolean
@@ -20,7 +20,7 @@ Partial Public Class SilaStoreItemControl
         InitializeComponent()
     End Sub
 
-    Public Sub New(ByVal repository As SilaStoreRepository)
+    Public Sub New(ByVal repository As VelratoStoreRepository)
         Me.New()
         SilaStoreAvailability.RequireAvailable()
         repo = repository
@@ -70,7 +70,7 @@ Partial Public Class SilaStoreItemControl
                 ClearInfo()
 
                 ' لم يُجهَّز المتجر بعد: حالة واحدة واضحة.
-                If Not SilaStoreRepository.Ready(c) Then
+                If Not VelratoStoreRepository.Ready(c) Then
                     panel.Enabled = False
                     priceInfo.Text = "جهز التكامل من إعدادات المتجر أولًا"
                     ' Keeping this false makes SaveHook return Nothing.
@@ -79,7 +79,7 @@ Partial Public Class SilaStoreItemControl
                 End If
 
                 ' المتجر مهيأ. التفعيل يحكم (تهيئة المتجر وتعطيله).
-                storeEnabled = CBool(SilaStoreRepository.Scalar(c, Nothing,
+                storeEnabled = CBool(VelratoStoreRepository.Scalar(c, Nothing,
                     "SELECT ISNULL((SELECT TOP(1) CONVERT(bit,Enabled) FROM sila_store.Settings WHERE Id=1),0)"))
                 If Not storeEnabled Then
                     published.Checked = False
@@ -100,7 +100,7 @@ Partial Public Class SilaStoreItemControl
                 ' Images need a saved item, meaning an id greater than 0.
                 imagesButton.Enabled = item > 0 AndAlso repo.Can("ChStoreImages")
 
-                Dim t = SilaStoreRepository.Table(c, Nothing, "SELECT * FROM sila_store.Product WHERE ItemID=@id",
+                Dim t = VelratoStoreRepository.Table(c, Nothing, "SELECT * FROM sila_store.Product WHERE ItemID=@id",
                                                   "@id", item)
                 ' Reset before reading so an item with no product row does not keep the previous
                 ' item's values.
@@ -119,7 +119,7 @@ Partial Public Class SilaStoreItemControl
                     version = DirectCast(r("Version"), Byte())
                 End If
 
-                Dim v = SilaStoreRepository.Table(c, Nothing,
+                Dim v = VelratoStoreRepository.Table(c, Nothing,
                                                   "SELECT p.CurrencyName,p.UnitID,p.UnitName,p.GuestPrice,p.MemberPrice,v.Balance,v.AvailableQuantity,v.InStock " _
                                                   & "FROM sila_store.v1_products p JOIN sila_store.v1_inventory v ON v.ItemID=p.ItemID WHERE p.ItemID=@id",
                                                   "@id", item)
@@ -130,7 +130,7 @@ Partial Public Class SilaStoreItemControl
                                      " من رصيد " & DisplayNumber(r("Balance"), "غير معروف") & " | " &
                                      If(CBool(r("InStock")), "متوفر", "غير متوفر")
                     Dim syncState = syncText
-                    Dim op = SilaStoreRepository.Table(c, Nothing,
+                    Dim op = VelratoStoreRepository.Table(c, Nothing,
                         "SELECT TOP(1) State,DeliveredAt FROM sila_store.Outbox WHERE EntityKind='product' AND EntityID=@id ORDER BY Revision DESC",
                         "@id", item.ToString())
                     If op.Rows.Count > 0 Then

@@ -91,7 +91,7 @@ Public NotInheritable Class SilaStoreOrderNotifications
             Using con As New SqlClient.SqlConnection(connectionString)
                 con.Open()
                 If Not SchemaReady(con) Then Return False
-                Dim demand = New SilaStoreRepository(connectionString, actor, Nothing)
+                Dim demand = New VelratoStoreRepository(connectionString, actor, Nothing)
                 demand.Demand(con, Nothing, "ChStoreOrders")
                 Using selected As New SqlClient.SqlCommand(
                     "SELECT COUNT(*) FROM sila_store.Settings WHERE Id=1 AND Enabled=1 AND BootstrapConfirmed=1", con)
@@ -113,7 +113,7 @@ Public NotInheritable Class SilaStoreOrderNotifications
            Not SilaPermissionEvaluator.CanExecuteLegacyField("ChStoreOrders", False) OrElse
            Not SchemaReady(con, tx) Then Return Nothing
 
-        Dim demand = New SilaStoreRepository(con.ConnectionString, actor, Nothing)
+        Dim demand = New VelratoStoreRepository(con.ConnectionString, actor, Nothing)
         demand.Demand(con, tx, "ChStoreOrders")
         Dim table = New DataTable()
         ' The notice must still match its Inbox row on all three keys, and its connector must
@@ -160,7 +160,7 @@ Public NotInheritable Class SilaStoreOrderNotifications
         ' When invoked, the callback rechecks session generation, connection, user and permission,
         ' and throws if any changed after authorization.
         Dim generation = VelratoSessionContext.Current.CacheKey
-        Dim repository = New SilaStoreRepository(
+        Dim repository = New VelratoStoreRepository(
             connectionString, actor,
             Sub()
                 If generation <> VelratoSessionContext.Current.CacheKey OrElse

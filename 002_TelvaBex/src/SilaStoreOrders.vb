@@ -81,23 +81,23 @@ Public NotInheritable Class SilaStoreOrders
     ''' error. Returns True once a row was either imported or marked failed. READPAST lets parallel
     ''' workers take different rows.
     ''' </summary>
-    Public Shared Function ProcessNext(repo As SilaStoreRepository) As Boolean
+    Public Shared Function ProcessNext(repo As VelratoStoreRepository) As Boolean
         Dim requestId = Guid.Empty
         Try
             Using C = repo.Open()
                 Using tx = C.BeginTransaction(IsolationLevel.ReadCommitted)
-                    Dim q = SilaStoreRepository.Table(C, tx, "SELECT TOP(1) * FROM sila_store.Inbox WITH(UPDLOCK,READPAST) WHERE State='pending' AND PreliminaryID IS NULL ORDER BY ReceivedAt")
+                    Dim q = VelratoStoreRepository.Table(C, tx, "SELECT TOP(1) * FROM sila_store.Inbox WITH(UPDLOCK,READPAST) WHERE State='pending' AND PreliminaryID IS NULL ORDER BY ReceivedAt")
                     If q.Rows.Count = 0 Then tx.Commit() : Return False
                     Dim r = q.Rows(0)
                     requestId = DirectCast(r("RequestID"), Guid)
-                    Dim settings = SilaStoreRepository.Table(C, tx, "SELECT * FROM sila_store.Settings WHERE Enabled=1 AND BootstrapConfirmed=1").Rows
+                    Dim settings = VelratoStoreRepository.Table(C, tx, "SELECT * FROM sila_store.Settings WHERE Enabled=1 AND BootstrapConfirmed=1").Rows
                     ' While settings are disabled, the claimed row is left pending and untouched.
                     If settings.Count = 0 Then tx.Commit() : Return False
                     Dim body = Parse(CStr(r("Payload")))
                     If CStr(body("order_id")) <> CStr(r("OrderID")) Then Throw New InvalidOperationException("STORE_ORDER_ID_MISMATCH")
                     Dim draft = BuildDraft(C, tx, settings(0), body)
                     Dim save = SilaInvoiceEntryService.SaveStoreInvoice(C, tx, draft, 0, True, 0)
-                    SilaStoreRepository.Exec(C, tx, "UPDATE sila_store.Inbox SET State='imported',PreliminarySheetID=@s,PreliminaryID=@f,PreliminaryNo=@n,ErrorCode=NULL,UpdatedAt=SYSUTCDATETIME() WHERE RequestID=@id", "@s", save.DocumentType, "@f", save.FatoraID, "@n", save.DocumentNo, "@id", requestId)
+                    VelratoStoreRepository.Exec(C, tx, "UPDATE sila_store.Inbox SET State='imported',PreliminarySheetID=@s,PreliminaryID=@f,PreliminaryNo=@n,ErrorCode=NULL,UpdatedAt=SYSUTCDATETIME() WHERE RequestID=@id", "@s", save.DocumentType, "@f", save.FatoraID, "@n", save.DocumentNo, "@id", requestId)
                     Emit(C, tx, CStr(r("OrderID")), "processing")
                     repo.Audit(C, tx, "order_import", CStr(r("OrderID")))
                     tx.Commit()
@@ -114,7 +114,7 @@ Public NotInheritable Class SilaStoreOrders
                 ' This uses a fresh connection because the import transaction was rolled back on
                 ' dispose. The WHERE clause stops an already-imported row from being marked
                 ' failed. The code is cut to 150 characters.
-                SilaStoreRepository.Exec(C, Nothing, "UPDATE sila_store.Inbox SET State='failed',ErrorCode=@c,UpdatedAt=SYSUTCDATETIME() WHERE RequestID=@id AND PreliminaryID IS NULL AND State='pending'", "@id", requestId, "@c", code.Substring(0, Math.Min(150, code.Length)))
+                VelratoStoreRepository.Exec(C, Nothing, "UPDATE sila_store.Inbox SET State='failed',ErrorCode=@c,UpdatedAt=SYSUTCDATETIME() WHERE RequestID=@id AND PreliminaryID IS NULL AND State='pending'", "@id", requestId, "@c", code.Substring(0, Math.Min(150, code.Length)))
             End Using
         End Try
         Return True
@@ -131,16 +131,16 @@ Public NotInheritable Class SilaStoreOrders
         If Not String.IsNullOrWhiteSpace(externalUser) Then
             ' The mapping must be enabled and point at a non-deleted tree row. Otherwise the order
             ' fails instead of falling back to the guest account.
-            Dim mapped = SilaStoreRepository.Scalar(C, tx, "SELECT t.TreeID FROM sila_store.Customer m JOIN dbo.TblTree t ON t.TreeID=m.TreeID WHERE m.ExternalUserID=@u AND m.Enabled=1 AND ISNULL(t.Del,0)=0", "@u", externalUser)
+            Dim mapped = VelratoStoreRepository.Scalar(C, tx, "SELECT t.TreeID FROM sila_store.Customer m JOIN dbo.TblTree t ON t.TreeID=m.TreeID WHERE m.ExternalUserID=@u AND m.Enabled=1 AND ISNULL(t.Del,0)=0", "@u", externalUser)
             If mapped Is Nothing Then Throw New InvalidOperationException("STORE_CUSTOMER_NOT_MAPPED")
             d.AccountId = Convert.ToInt32(mapped)
-            If Convert.ToInt32(SilaStoreRepository.Scalar(C, tx, "SELECT TreeCurrID FROM dbo.TblTree WHERE TreeID=@id", "@id", d.AccountId)) <> d.CurrID Then Throw New InvalidOperationException("STORE_ACCOUNT_CURRENCY_MISMATCH")
+            If Convert.ToInt32(VelratoStoreRepository.Scalar(C, tx, "SELECT TreeCurrID FROM dbo.TblTree WHERE TreeID=@id", "@id", d.AccountId)) <> d.CurrID Then Throw New InvalidOperationException("STORE_ACCOUNT_CURRENCY_MISMATCH")
         End If
-        Dim currency = SilaStoreRepository.Scalar(C, tx, "SELECT CurrSarf FROM dbo.TblCurrency WHERE CurrID=@id AND ISNULL(Del,0)=0", "@id", d.CurrID)
+        Dim currency = VelratoStoreRepository.Scalar(C, tx, "SELECT CurrSarf FROM dbo.TblCurrency WHERE CurrID=@id AND ISNULL(Del,0)=0", "@id", d.CurrID)
         If currency Is Nothing OrElse IsDBNull(currency) OrElse CDec(currency) <= 0D Then Throw New InvalidOperationException("STORE_CURRENCY_INVALID")
         ' currency_rate is optional. When sent, it must equal the current CurrSarf exactly.
         d.CurrSarf = CDec(currency) : If body("currency_rate") IsNot Nothing AndAlso Number(body, "currency_rate") <> d.CurrSarf Then Throw New InvalidOperationException("STORE_CURRENCY_RATE_CHANGED")
-        Dim sheet = SilaStoreRepository.Table(C, tx, "SELECT * FROM dbo.TblSheet WHERE SheetID=@s AND DocumentType=5 AND ISNULL(Del,0)=0", "@s", d.SheetId)
+        Dim sheet = VelratoStoreRepository.Table(C, tx, "SELECT * FROM dbo.TblSheet WHERE SheetID=@s AND DocumentType=5 AND ISNULL(Del,0)=0", "@s", d.SheetId)
         If sheet.Rows.Count <> 1 Then Throw New InvalidOperationException("STORE_PRELIMINARY_SHEET")
         d.CostCenterId = If(IsDBNull(sheet.Rows(0)("FatoraTreeCostID")), 0, CInt(sheet.Rows(0)("FatoraTreeCostID"))) : Dim customer = CType(body("customer"), JObject) : d.Note = "طلب المتجر: " & CStr(body("order_id")) & vbCrLf & String.Join(" | ", customer.Properties().Select(Function(p) p.Name & ": " & CStr(p.Value))) & vbCrLf & CStr(body("note"))
         Dim lineIds As New HashSet(Of String)(StringComparer.Ordinal)
@@ -154,10 +154,10 @@ Public NotInheritable Class SilaStoreOrders
             If q <= 0D OrElse price <= 0D Then Throw New InvalidOperationException("STORE_PRICE_OR_QUANTITY_REQUIRED")
             If ID(r, "currency_id") <> d.CurrID Then Throw New InvalidOperationException("STORE_LINE_CURRENCY")
             ' The unit must be the item's default unit and the product must be published.
-            Dim info = SilaStoreRepository.Table(C, tx, "SELECT i.ItemName,i.ItemCost,u.UnitKmia FROM dbo.TblItem i JOIN dbo.TblUnity u ON u.ItemID=i.ItemID AND u.UnitDefult=1 JOIN sila_store.Product p ON p.ItemID=i.ItemID WHERE i.ItemID=@i AND u.UnitID=@u AND ISNULL(i.Del,0)=0 AND p.Published=1", "@i", item, "@u", unit)
+            Dim info = VelratoStoreRepository.Table(C, tx, "SELECT i.ItemName,i.ItemCost,u.UnitKmia FROM dbo.TblItem i JOIN dbo.TblUnity u ON u.ItemID=i.ItemID AND u.UnitDefult=1 JOIN sila_store.Product p ON p.ItemID=i.ItemID WHERE i.ItemID=@i AND u.UnitID=@u AND ISNULL(i.Del,0)=0 AND p.Published=1", "@i", item, "@u", unit)
             If info.Rows.Count <> 1 Then Throw New InvalidOperationException("STORE_ITEM_OR_UNIT_UNAVAILABLE")
             Dim conv = CDec(info.Rows(0)("UnitKmia")) : If conv <= 0D Then Throw New InvalidOperationException("STORE_UNIT_FACTOR")
-            Dim quote = SilaStoreRepository.Table(C, tx, "EXEC sila_store.v1_quote @ItemID=@i,@ExternalUserID=@u", "@i", item, "@u", If(Not String.IsNullOrWhiteSpace(externalUser), CObj(externalUser), DBNull.Value))
+            Dim quote = VelratoStoreRepository.Table(C, tx, "EXEC sila_store.v1_quote @ItemID=@i,@ExternalUserID=@u", "@i", item, "@u", If(Not String.IsNullOrWhiteSpace(externalUser), CObj(externalUser), DBNull.Value))
             If quote.Rows.Count <> 1 OrElse IsDBNull(quote.Rows(0)("Price")) Then Throw New InvalidOperationException("STORE_PRICE_HIDDEN")
             ' Example: quote Price 10, CurrencyRate 1, CurrSarf 3.75 gives 10 × 1 / 3.75 =
             ' 2.6666…, which rounds to 2.667. A mismatch does not reject the line. It is written
@@ -168,7 +168,7 @@ Public NotInheritable Class SilaStoreOrders
             d.Items.Add(New VelratoInvoiceEntryLineDraft With {.ItemId = item, .ItemName = CStr(info.Rows(0)("ItemName")), .UnitID = unit, .UnitKmia = conv, .FatoraKmia = q, .Kmia = q * conv, .Price = price, .LineTotal = Decimal.Round(price * q, 3), .ItemCost = If(IsDBNull(info.Rows(0)("ItemCost")), 0D, CDec(info.Rows(0)("ItemCost"))), .Note = CStr(r("note"))})
         Next
         If shipping > 0D Then
-            Dim s = SilaStoreRepository.Table(C, tx, "SELECT i.ItemID,i.ItemName,u.UnitID,u.UnitKmia FROM dbo.TblItem i JOIN dbo.TblUnity u ON u.ItemID=i.ItemID AND u.UnitDefult=1 WHERE i.ItemID=@i AND i.ItemType=1 AND ISNULL(i.Del,0)=0", "@i", settings("ShippingItemID"))
+            Dim s = VelratoStoreRepository.Table(C, tx, "SELECT i.ItemID,i.ItemName,u.UnitID,u.UnitKmia FROM dbo.TblItem i JOIN dbo.TblUnity u ON u.ItemID=i.ItemID AND u.UnitDefult=1 WHERE i.ItemID=@i AND i.ItemType=1 AND ISNULL(i.Del,0)=0", "@i", settings("ShippingItemID"))
             If s.Rows.Count <> 1 Then Throw New InvalidOperationException("STORE_SHIPPING_REQUIRES_MAPPING")
             Dim r = s.Rows(0)
             ' Shipping is one unit at the shipping price. Approve recognises this line by the
@@ -184,18 +184,18 @@ Public NotInheritable Class SilaStoreOrders
     ''' Idempotent. Once SalesID is set, the stored sale is returned without redoing anything.
     ''' Serializable isolation plus the locks below keep the checked rows unchanged until commit.
     ''' </summary>
-    Public Shared Function Approve(repo As SilaStoreRepository, request As Guid, acceptPriceDifference As Boolean, Optional shift As Long = 0) As VelratoInvoiceEntrySaveResult
+    Public Shared Function Approve(repo As VelratoStoreRepository, request As Guid, acceptPriceDifference As Boolean, Optional shift As Long = 0) As VelratoInvoiceEntrySaveResult
         Using C = repo.Open(), tx = C.BeginTransaction(IsolationLevel.Serializable)
             repo.Demand(C, tx, "ChStoreOrders")
-            Dim o = SilaStoreRepository.Table(C, tx, "SELECT * FROM sila_store.Inbox WITH(UPDLOCK,HOLDLOCK) WHERE RequestID=@id", "@id", request).Rows(0)
+            Dim o = VelratoStoreRepository.Table(C, tx, "SELECT * FROM sila_store.Inbox WITH(UPDLOCK,HOLDLOCK) WHERE RequestID=@id", "@id", request).Rows(0)
             If Not IsDBNull(o("SalesID")) Then
                 Return New VelratoInvoiceEntrySaveResult With {.FatoraID = CInt(o("SalesID")), .DocumentType = CInt(o("SalesSheetID")), .DocumentNo = CStr(o("SalesNo"))}
             End If
             If CStr(o("Status")) = "cancelled" OrElse IsDBNull(o("PreliminaryID")) Then Throw New InvalidOperationException("STORE_ORDER_NOT_APPROVABLE")
-            Dim s = SilaStoreRepository.Table(C, tx, "SELECT * FROM sila_store.Settings WHERE Id=1").Rows(0)
+            Dim s = VelratoStoreRepository.Table(C, tx, "SELECT * FROM sila_store.Settings WHERE Id=1").Rows(0)
             repo.DemandSales(C, tx, CInt(s("SalesSheetID")), shift)
             ' The preliminary must still exist, undeleted, under the same sheet.
-            Dim f = SilaStoreRepository.Table(C, tx, "SELECT * FROM dbo.TblFatora WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@f AND DocumentType=@s AND ISNULL(Del,0)=0", "@f", o("PreliminaryID"), "@s", o("PreliminarySheetID"))
+            Dim f = VelratoStoreRepository.Table(C, tx, "SELECT * FROM dbo.TblFatora WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@f AND DocumentType=@s AND ISNULL(Del,0)=0", "@f", o("PreliminaryID"), "@s", o("PreliminarySheetID"))
             If f.Rows.Count <> 1 Then Throw New InvalidOperationException("STORE_PRELIMINARY_CHANGED")
             ' A nonzero FatoraBusy blocks approval.
             If Not IsDBNull(f.Rows(0)("FatoraBusy")) AndAlso CInt(f.Rows(0)("FatoraBusy")) <> 0 Then Throw New InvalidOperationException("STORE_PRELIMINARY_OPEN_FOR_EDIT")
@@ -205,13 +205,13 @@ Public NotInheritable Class SilaStoreOrders
             If d.StoreId <> CInt(s("StoreID")) Then Throw New InvalidOperationException("STORE_WAREHOUSE_CHANGED")
             If d.CurrSarf <= 0D OrElse d.Discount < 0D Then Throw New InvalidOperationException("STORE_CURRENCY_OR_DISCOUNT")
             ' The account must be undeleted and have no child rows.
-            Dim acc = SilaStoreRepository.Table(C, tx, "SELECT TreeID,TreeCurrID FROM dbo.TblTree t WHERE TreeID=@id AND ISNULL(Del,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree ch WHERE ch.TreeParentID=t.TreeID)", "@id", d.AccountId)
+            Dim acc = VelratoStoreRepository.Table(C, tx, "SELECT TreeID,TreeCurrID FROM dbo.TblTree t WHERE TreeID=@id AND ISNULL(Del,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree ch WHERE ch.TreeParentID=t.TreeID)", "@id", d.AccountId)
             If acc.Rows.Count <> 1 Then Throw New InvalidOperationException("STORE_ACCOUNT_INVALID")
             If Not String.IsNullOrWhiteSpace(CStr(body("external_user_id"))) Then
-                Dim mapped = Convert.ToInt32(SilaStoreRepository.Scalar(C, tx, "SELECT COUNT(*) FROM sila_store.Customer WHERE ExternalUserID=@u AND TreeID=@a AND Enabled=1", "@u", CStr(body("external_user_id")), "@a", d.AccountId))
+                Dim mapped = Convert.ToInt32(VelratoStoreRepository.Scalar(C, tx, "SELECT COUNT(*) FROM sila_store.Customer WHERE ExternalUserID=@u AND TreeID=@a AND Enabled=1", "@u", CStr(body("external_user_id")), "@a", d.AccountId))
                 If mapped <> 1 OrElse CInt(acc.Rows(0)("TreeCurrID")) <> d.CurrID Then Throw New InvalidOperationException("STORE_ACCOUNT_OR_CURRENCY_CHANGED")
             End If
-            Dim lines = SilaStoreRepository.Table(C, tx, "SELECT * FROM dbo.TblFatoraHaraka WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@f AND DocumentType=@s AND ISNULL(HideRow,0)=0 ORDER BY ItemID", "@f", o("PreliminaryID"), "@s", o("PreliminarySheetID"))
+            Dim lines = VelratoStoreRepository.Table(C, tx, "SELECT * FROM dbo.TblFatoraHaraka WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@f AND DocumentType=@s AND ISNULL(HideRow,0)=0 ORDER BY ItemID", "@f", o("PreliminaryID"), "@s", o("PreliminarySheetID"))
             For Each R As DataRow In lines.Rows
                 Dim item = CInt(R("ItemID")), q = CDec(R("FatoraKmia")), conv = CDec(R("UnitKmia")), price = CDec(R("CurrSar"))
                 ' This must match how BuildDraft writes the shipping line. Otherwise that line is
@@ -220,21 +220,21 @@ Public NotInheritable Class SilaStoreOrders
                 If q <= 0D OrElse price <= 0D OrElse conv <= 0D Then Throw New InvalidOperationException("STORE_LINE_INVALID")
                 ' A shipping line may pass without a published product, but only when its item has
                 ' ItemType 1.
-                Dim info = SilaStoreRepository.Table(C, tx, "SELECT i.ItemName,i.ItemType,i.ItemCost,i.ItemHasSerialNumber,u.UnitKmia FROM dbo.TblItem i WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblUnity u ON u.UnitDefult=1 AND u.ItemID=i.ItemID LEFT JOIN sila_store.Product p ON p.ItemID=i.ItemID WHERE i.ItemID=@i AND u.UnitID=@u AND ISNULL(i.Del,0)=0 AND (p.Published=1 OR (@ship=1 AND i.ItemType=1))", "@i", item, "@u", R("UnitID"), "@ship", shipping)
+                Dim info = VelratoStoreRepository.Table(C, tx, "SELECT i.ItemName,i.ItemType,i.ItemCost,i.ItemHasSerialNumber,u.UnitKmia FROM dbo.TblItem i WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblUnity u ON u.UnitDefult=1 AND u.ItemID=i.ItemID LEFT JOIN sila_store.Product p ON p.ItemID=i.ItemID WHERE i.ItemID=@i AND u.UnitID=@u AND ISNULL(i.Del,0)=0 AND (p.Published=1 OR (@ship=1 AND i.ItemType=1))", "@i", item, "@u", R("UnitID"), "@ship", shipping)
                 If info.Rows.Count <> 1 OrElse CDec(info.Rows(0)("UnitKmia")) <> conv Then Throw New InvalidOperationException("STORE_ITEM_OR_UNIT_CHANGED")
                 If Not IsDBNull(info.Rows(0)("ItemHasSerialNumber")) AndAlso CInt(info.Rows(0)("ItemHasSerialNumber")) <> 0 Then Throw New InvalidOperationException("STORE_SERIAL_ALLOCATION_REQUIRED")
                 ' OBJECT_ID returns NULL when the table does not exist, which skips the expiry
                 ' check.
-                If Not IsDBNull(SilaStoreRepository.Scalar(C, tx, "SELECT OBJECT_ID('dbo.TblSlahiaDate')")) AndAlso Convert.ToInt32(SilaStoreRepository.Scalar(C, tx, "SELECT COUNT(*) FROM dbo.TblSlahiaDate WHERE ItemID=@i AND StoreID=@s AND SlahiaMelsavel<>0", "@i", item, "@s", d.StoreId)) > 0 Then Throw New InvalidOperationException("STORE_EXPIRY_ALLOCATION_REQUIRED")
+                If Not IsDBNull(VelratoStoreRepository.Scalar(C, tx, "SELECT OBJECT_ID('dbo.TblSlahiaDate')")) AndAlso Convert.ToInt32(VelratoStoreRepository.Scalar(C, tx, "SELECT COUNT(*) FROM dbo.TblSlahiaDate WHERE ItemID=@i AND StoreID=@s AND SlahiaMelsavel<>0", "@i", item, "@s", d.StoreId)) > 0 Then Throw New InvalidOperationException("STORE_EXPIRY_ALLOCATION_REQUIRED")
                 If CInt(info.Rows(0)("ItemType")) <> 1 Then
-                    Dim stock = SilaStoreRepository.Table(C, tx, "SELECT * FROM sila_store.v1_inventory WHERE ItemID=@i", "@i", item).Rows(0)
+                    Dim stock = VelratoStoreRepository.Table(C, tx, "SELECT * FROM sila_store.v1_inventory WHERE ItemID=@i", "@i", item).Rows(0)
                     ' Quantities are summed over all lines of the same item, so split lines cannot
                     ' each pass against the same stock.
                     Dim requested = lines.AsEnumerable().Where(Function(x) CInt(x("ItemID")) = item).Sum(Function(x) CDec(x("FatoraKmia")))
                     If IsDBNull(stock("Balance")) OrElse CDec(stock("AvailableQuantity")) < requested Then Throw New InvalidOperationException("STORE_INSUFFICIENT_STOCK")
                 End If
                 If Not shipping Then
-                    Dim quote = SilaStoreRepository.Table(C, tx, "EXEC sila_store.v1_quote @ItemID=@i,@ExternalUserID=@u", "@i", item, "@u", If(Not String.IsNullOrWhiteSpace(CStr(body("external_user_id"))), CObj(CStr(body("external_user_id"))), DBNull.Value)).Rows(0)
+                    Dim quote = VelratoStoreRepository.Table(C, tx, "EXEC sila_store.v1_quote @ItemID=@i,@ExternalUserID=@u", "@i", item, "@u", If(Not String.IsNullOrWhiteSpace(CStr(body("external_user_id"))), CObj(CStr(body("external_user_id"))), DBNull.Value)).Rows(0)
                     If IsDBNull(quote("Price")) Then Throw New InvalidOperationException("STORE_PRICE_HIDDEN")
                     ' acceptPriceDifference lets staff approve at the preliminary price even when
                     ' the current quote differs.
@@ -248,7 +248,7 @@ Public NotInheritable Class SilaStoreOrders
                 Dim save = SilaInvoiceEntryService.SaveStoreInvoice(C, tx, d, CInt(repo.Actor), False, shift)
                 ' The preliminary is marked Del=2 in the same transaction. Cancellation uses Del=1
                 ' instead.
-                SilaStoreRepository.Exec(C, tx, "UPDATE sila_store.Inbox SET SalesSheetID=@s,SalesID=@f,SalesNo=@n,Status='confirmed',State='approved',UpdatedAt=SYSUTCDATETIME() WHERE RequestID=@id; UPDATE dbo.TblFatora SET Del=2 WHERE FatoraID=@p AND DocumentType=@ps", "@s", save.DocumentType, "@f", save.FatoraID, "@n", save.DocumentNo, "@id", request, "@p", o("PreliminaryID"), "@ps", o("PreliminarySheetID"))
+                VelratoStoreRepository.Exec(C, tx, "UPDATE sila_store.Inbox SET SalesSheetID=@s,SalesID=@f,SalesNo=@n,Status='confirmed',State='approved',UpdatedAt=SYSUTCDATETIME() WHERE RequestID=@id; UPDATE dbo.TblFatora SET Del=2 WHERE FatoraID=@p AND DocumentType=@ps", "@s", save.DocumentType, "@f", save.FatoraID, "@n", save.DocumentNo, "@id", request, "@p", o("PreliminaryID"), "@ps", o("PreliminarySheetID"))
                 Emit(C, tx, CStr(o("OrderID")), "confirmed")
                 repo.Audit(C, tx, "order_approved", CStr(o("OrderID")))
                 tx.Commit()
@@ -261,11 +261,11 @@ Public NotInheritable Class SilaStoreOrders
     ''' Transitions: cancelled and delivered are final. delivered needs a sale. Once a sale exists,
     ''' only delivered is allowed. pending_review needs an imported preliminary.
     ''' </summary>
-    Public Shared Sub Status(repo As SilaStoreRepository, request As Guid, value As String)
+    Public Shared Sub Status(repo As VelratoStoreRepository, request As Guid, value As String)
         If Not {"pending_review", "delivered", "cancelled"}.Contains(value) Then Throw New ArgumentException()
         Using C = repo.Open(), tx = C.BeginTransaction()
             repo.Demand(C, tx, "ChStoreOrders")
-            Dim r = SilaStoreRepository.Table(C, tx, "SELECT * FROM sila_store.Inbox WITH(UPDLOCK,HOLDLOCK) WHERE RequestID=@id", "@id", request).Rows(0)
+            Dim r = VelratoStoreRepository.Table(C, tx, "SELECT * FROM sila_store.Inbox WITH(UPDLOCK,HOLDLOCK) WHERE RequestID=@id", "@id", request).Rows(0)
             Dim current = CStr(r("Status"))
             ' A repeated status returns without commit, so the transaction rolls back and no
             ' notification is queued.
@@ -274,8 +274,8 @@ Public NotInheritable Class SilaStoreOrders
             If current = "cancelled" OrElse current = "delivered" OrElse (value = "delivered" AndAlso IsDBNull(r("SalesID"))) OrElse (value <> "delivered" AndAlso Not IsDBNull(r("SalesID"))) Then Throw New InvalidOperationException("STORE_INVALID_TRANSITION")
             ' Cancelling only marks an undeleted preliminary deleted. An order without one just
             ' changes status.
-            If value = "cancelled" AndAlso Not IsDBNull(r("PreliminaryID")) Then SilaStoreRepository.Exec(C, tx, "UPDATE dbo.TblFatora SET Del=1 WHERE FatoraID=@f AND DocumentType=@s AND ISNULL(Del,0)=0", "@f", r("PreliminaryID"), "@s", r("PreliminarySheetID"))
-            SilaStoreRepository.Exec(C, tx, "UPDATE sila_store.Inbox SET Status=@s,State=CASE WHEN @s='cancelled' THEN 'cancelled' ELSE State END,UpdatedAt=SYSUTCDATETIME() WHERE RequestID=@id", "@s", value, "@id", request)
+            If value = "cancelled" AndAlso Not IsDBNull(r("PreliminaryID")) Then VelratoStoreRepository.Exec(C, tx, "UPDATE dbo.TblFatora SET Del=1 WHERE FatoraID=@f AND DocumentType=@s AND ISNULL(Del,0)=0", "@f", r("PreliminaryID"), "@s", r("PreliminarySheetID"))
+            VelratoStoreRepository.Exec(C, tx, "UPDATE sila_store.Inbox SET Status=@s,State=CASE WHEN @s='cancelled' THEN 'cancelled' ELSE State END,UpdatedAt=SYSUTCDATETIME() WHERE RequestID=@id", "@s", value, "@id", request)
             Emit(C, tx, CStr(r("OrderID")), value) : repo.Audit(C, tx, "order_" & value, CStr(r("OrderID"))) : tx.Commit()
         End Using
     End Sub
@@ -284,6 +284,6 @@ Public NotInheritable Class SilaStoreOrders
     ''' transaction commits.
     ''' </summary>
     Private Shared Sub Emit(c As SqlConnection, tx As SqlTransaction, order As String, status As String)
-        SilaStoreRepository.Enqueue(c, tx, "order", order, "order.status.changed", New JObject From {{"order_id", order}, {"status", status}})
+        VelratoStoreRepository.Enqueue(c, tx, "order", order, "order.status.changed", New JObject From {{"order_id", order}, {"status", status}})
     End Sub
 End Class

@@ -40,7 +40,7 @@ Public NotInheritable Class SilaStoreSetupService
     End Class
 
     ' قراءة قيم الربط المقترحة فقط؛ لا كتابة.
-    Public Shared Function Propose(repo As SilaStoreRepository) As Proposal
+    Public Shared Function Propose(repo As VelratoStoreRepository) As Proposal
         Dim p As New Proposal
         p.Stores = repo.Read("SELECT StoreID ID,StoreName Name FROM dbo.TblStore ORDER BY StoreID")
         p.SalesBooks = repo.Read("SELECT SheetID ID,SheetName Name FROM dbo.TblSheet WHERE DocumentType=1 AND ISNULL(Del,0)=0 ORDER BY SheetID")
@@ -48,11 +48,11 @@ Public NotInheritable Class SilaStoreSetupService
         Dim st = repo.Settings()
         ' The store falls back to the lowest-ID store whenever the saved one is missing or
         ' invalid.
-        p.StoreID = Pick(SilaStoreRepository.Column(Of Long)(st, "StoreID", 0), p.Stores, True)
+        p.StoreID = Pick(VelratoStoreRepository.Column(Of Long)(st, "StoreID", 0), p.Stores, True)
         ' The sales book is auto-picked only when exactly one exists.
-        p.SalesSheetID = Pick(SilaStoreRepository.Column(Of Long)(st, "SalesSheetID", 0), p.SalesBooks, p.SalesBooks.Rows.Count = 1)
+        p.SalesSheetID = Pick(VelratoStoreRepository.Column(Of Long)(st, "SalesSheetID", 0), p.SalesBooks, p.SalesBooks.Rows.Count = 1)
         Dim prelimRow = p.PreliminaryBooks.AsEnumerable().FirstOrDefault(Function(r) CStr(r("Name")) = PreliminaryBookName)
-        p.PreliminarySheetID = Pick(SilaStoreRepository.Column(Of Long)(st, "PreliminarySheetID", 0), p.PreliminaryBooks, p.PreliminaryBooks.Rows.Count = 1)
+        p.PreliminarySheetID = Pick(VelratoStoreRepository.Column(Of Long)(st, "PreliminarySheetID", 0), p.PreliminaryBooks, p.PreliminaryBooks.Rows.Count = 1)
         ' If neither the setting nor a single candidate applies, the book named
         ' PreliminaryBookName is used.
         If p.PreliminarySheetID <= 0 AndAlso prelimRow IsNot Nothing Then
@@ -67,7 +67,7 @@ Public NotInheritable Class SilaStoreSetupService
         Dim parent = repo.Read("SELECT TOP(1) ISNULL(TreeID_Customer,0) FROM dbo.TblTreeStatic")
         ' 0 means no customer parent, which disables guest creation.
         p.CustomerParentID = If(parent.Rows.Count = 1, Convert.ToInt64(parent.Rows(0)(0)), 0)
-        Dim existingGuest = SilaStoreRepository.Column(Of Long)(st, "GuestAccountID", 0)
+        Dim existingGuest = VelratoStoreRepository.Column(Of Long)(st, "GuestAccountID", 0)
         ' A saved guest is kept only while it is a live leaf. Otherwise it is looked up by name
         ' under the customer parent.
         If existingGuest > 0 AndAlso IsLeafAccount(repo, existingGuest) Then
@@ -95,14 +95,14 @@ Public NotInheritable Class SilaStoreSetupService
         Return 0
     End Function
 
-    Public Shared Function IsLeafAccount(repo As SilaStoreRepository, id As Long) As Boolean
+    Public Shared Function IsLeafAccount(repo As VelratoStoreRepository, id As Long) As Boolean
         ' True only for a live account with no live children. Missing or deleted IDs give false.
         Return CInt(repo.Read("SELECT COUNT(*) FROM dbo.TblTree t WHERE TreeID=@id AND ISNULL(Del,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree x WHERE x.TreeParentID=t.TreeID AND ISNULL(x.Del,0)=0)", "@id", id).Rows(0)(0)) = 1
     End Function
 
     ' ينشئ دفتر «مبدئيات المتجر» (نوع 5) نسخةً من دفتر المبيعات تحت قفل تطبيقي، وينشئ
     ' جدول الترقيم إن لزم، وينسخ ربط المجموعات ويمنح مجموعة المستخدم الحالي رؤيته.
-    Public Shared Function EnsurePreliminaryBook(repo As SilaStoreRepository, salesSheetID As Long, storeID As Long) As Long
+    Public Shared Function EnsurePreliminaryBook(repo As VelratoStoreRepository, salesSheetID As Long, storeID As Long) As Long
         Dim createdID As Long = 0
         Using cn = repo.Open()
             Using tx = cn.BeginTransaction(IsolationLevel.Serializable)
@@ -110,26 +110,26 @@ Public NotInheritable Class SilaStoreSetupService
                 ' This app lock serialises setup across all sessions. Because it is owned by the
                 ' transaction, it is released at commit or rollback. If it cannot be taken within
                 ' 15 seconds, error 51111 is raised.
-                SilaStoreRepository.Exec(cn, tx, "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource='SilaStore:Setup',@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=15000; IF @r<0 THROW 51111,'STORE_SETUP_BUSY',1;")
+                VelratoStoreRepository.Exec(cn, tx, "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource='SilaStore:Setup',@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=15000; IF @r<0 THROW 51111,'STORE_SETUP_BUSY',1;")
                 ' If the book already exists, its ID is returned without changes. The commit
                 ' releases the lock.
-                Dim exists = SilaStoreRepository.Scalar(cn, tx, "SELECT TOP(1) SheetID FROM dbo.TblSheet WHERE SheetName=@n AND DocumentType=5 AND ISNULL(Del,0)=0 ORDER BY SheetID", "@n", PreliminaryBookName)
+                Dim exists = VelratoStoreRepository.Scalar(cn, tx, "SELECT TOP(1) SheetID FROM dbo.TblSheet WHERE SheetName=@n AND DocumentType=5 AND ISNULL(Del,0)=0 ORDER BY SheetID", "@n", PreliminaryBookName)
                 If exists IsNot Nothing AndAlso Not IsDBNull(exists) Then
                     tx.Commit()
                     Return Convert.ToInt64(exists)
                 End If
                 ' Any other row with this name, including a deleted one, blocks creation so the
                 ' name stays unique among books.
-                If Convert.ToInt32(SilaStoreRepository.Scalar(cn, tx, "SELECT COUNT(*) FROM dbo.TblSheet WHERE SheetName=@n", "@n", PreliminaryBookName)) > 0 Then
+                If Convert.ToInt32(VelratoStoreRepository.Scalar(cn, tx, "SELECT COUNT(*) FROM dbo.TblSheet WHERE SheetName=@n", "@n", PreliminaryBookName)) > 0 Then
                     Throw New InvalidOperationException("يوجد دفتر باسم «مبدئيات المتجر» من نوع آخر أو محذوف؛ أعد تسميته من شاشة الدفاتر أو اختر دفتر مبدئيات موجودًا.")
                 End If
                 ' The source must be exactly one live sales book. Otherwise the copy SELECT could
                 ' return no row.
-                If Convert.ToInt32(SilaStoreRepository.Scalar(cn, tx, "SELECT COUNT(*) FROM dbo.TblSheet WHERE SheetID=@s AND DocumentType=1 AND ISNULL(Del,0)=0", "@s", salesSheetID)) <> 1 Then
+                If Convert.ToInt32(VelratoStoreRepository.Scalar(cn, tx, "SELECT COUNT(*) FROM dbo.TblSheet WHERE SheetID=@s AND DocumentType=1 AND ISNULL(Del,0)=0", "@s", salesSheetID)) <> 1 Then
                     Throw New InvalidOperationException("اختر دفتر المبيعات أولًا؛ يُنسخ منه دفتر المبدئيات بحساباته.")
                 End If
                 ' تُنسخ كل أعمدة الدفتر القابلة للإدخال ما عدا الهوية والمحسوبة.
-                Dim cols = SilaStoreRepository.Table(cn, tx, "SELECT c.name FROM sys.columns c JOIN sys.types t ON t.user_type_id=c.user_type_id WHERE c.object_id=OBJECT_ID(N'dbo.TblSheet') AND c.is_identity=0 AND c.is_computed=0 AND t.name NOT IN('timestamp','rowversion') ORDER BY c.column_id")
+                Dim cols = VelratoStoreRepository.Table(cn, tx, "SELECT c.name FROM sys.columns c JOIN sys.types t ON t.user_type_id=c.user_type_id WHERE c.object_id=OBJECT_ID(N'dbo.TblSheet') AND c.is_identity=0 AND c.is_computed=0 AND t.name NOT IN('timestamp','rowversion') ORDER BY c.column_id")
                 Dim names As List(Of String) = cols.AsEnumerable _
                     .Select(Function(r) CStr(r("name"))).ToList()
                 ' These values replace the copied ones. Matching ignores case against the names
@@ -146,23 +146,23 @@ Public NotInheritable Class SilaStoreSetupService
                     "INSERT dbo.TblSheet(" & String.Join(",", names.Select(Function(n) "[" & n & "]")) & ") OUTPUT INSERTED.SheetID INTO @created " &
                     "SELECT " & String.Join(",", names.Select(Function(n) If([overrides].ContainsKey(n), [overrides](n), "[" & n & "]"))) &
                     " FROM dbo.TblSheet WHERE SheetID=@sales; SELECT TOP(1) SheetID FROM @created;"
-                createdID = Convert.ToInt64(SilaStoreRepository.Scalar(cn, tx, create,
+                createdID = Convert.ToInt64(VelratoStoreRepository.Scalar(cn, tx, create,
                     "@name", PreliminaryBookName, "@user", repo.Actor, "@store", storeID, "@sales", salesSheetID))
                 If createdID <= 0 Then Throw New InvalidOperationException("تعذر إنشاء دفتر المبدئيات")
                 ' The numbering table is named from the new ID, for example 42 gives
                 ' TblFatoraTempPayNo_42. It is created only when no object with that name exists.
                 Dim tempTable As String = "TblFatoraTempPayNo_" & createdID.ToString(CultureInfo.InvariantCulture)
-                If IsDBNull(SilaStoreRepository.Scalar(cn, tx, "SELECT OBJECT_ID(@t)", "@t", "dbo." & tempTable)) Then
-                    SilaStoreRepository.Exec(cn, tx, "CREATE TABLE [dbo].[" & tempTable & "]([FatoraID] [bigint] IDENTITY(1,1) NOT NULL,[SaveUser] [bigint] NULL, CONSTRAINT [PK_" & tempTable & "] PRIMARY KEY CLUSTERED ([FatoraID] ASC))")
+                If IsDBNull(VelratoStoreRepository.Scalar(cn, tx, "SELECT OBJECT_ID(@t)", "@t", "dbo." & tempTable)) Then
+                    VelratoStoreRepository.Exec(cn, tx, "CREATE TABLE [dbo].[" & tempTable & "]([FatoraID] [bigint] IDENTITY(1,1) NOT NULL,[SaveUser] [bigint] NULL, CONSTRAINT [PK_" & tempTable & "] PRIMARY KEY CLUSTERED ([FatoraID] ASC))")
                 End If
-                SilaStoreRepository.Exec(cn, tx, "UPDATE dbo.TblSheet SET TblNoName=@t WHERE SheetID=@id", "@t", tempTable, "@id", createdID)
+                VelratoStoreRepository.Exec(cn, tx, "UPDATE dbo.TblSheet SET TblNoName=@t WHERE SheetID=@id", "@t", tempTable, "@id", createdID)
                 ' ربط المجموعات نفسها المرتبطة بدفتر المبيعات.
-                SilaStoreRepository.Exec(cn, tx, "INSERT dbo.TblGroupAndSheet(GroupNo,SheetID) SELECT DISTINCT g.GroupNo,@id " &
+                VelratoStoreRepository.Exec(cn, tx, "INSERT dbo.TblGroupAndSheet(GroupNo,SheetID) SELECT DISTINCT g.GroupNo,@id " &
                     "FROM dbo.TblGroupAndSheet g WHERE g.SheetID=@sales AND g.GroupNo IS NOT NULL " &
                     "AND NOT EXISTS(SELECT 1 FROM dbo.TblGroupAndSheet x WHERE x.GroupNo=g.GroupNo AND x.SheetID=@id)",
                     "@id", createdID, "@sales", salesSheetID)
                 ' منح المستخدم الحالي الرؤية عبر مجموعته.
-                SilaStoreRepository.Exec(cn, tx, "INSERT dbo.TblGroupAndSheet(GroupNo,SheetID) SELECT u.GroupNo,@id FROM dbo.TblUser u " &
+                VelratoStoreRepository.Exec(cn, tx, "INSERT dbo.TblGroupAndSheet(GroupNo,SheetID) SELECT u.GroupNo,@id FROM dbo.TblUser u " &
                     "WHERE u.UserNo=@u AND u.GroupNo IS NOT NULL " &
                     "AND NOT EXISTS(SELECT 1 FROM dbo.TblGroupAndSheet x WHERE x.GroupNo=u.GroupNo AND x.SheetID=@id)",
                     "@id", createdID, "@u", repo.Actor)
@@ -182,7 +182,7 @@ Public NotInheritable Class SilaStoreSetupService
 
     ' ينشئ حساب «عملاء المتجر الإلكتروني» تحت حساب العملاء الرئيسي بترقيم الأشقاء، ويرفض
     ' ترقيمًا غير متوافق. حساب موجود بالاسم نفسه يُعاد استخدامه.
-    Public Shared Function EnsureGuestAccount(repo As SilaStoreRepository) As Long
+    Public Shared Function EnsureGuestAccount(repo As VelratoStoreRepository) As Long
         Dim createdID As Long = 0
         ' Returns early if a guest already exists. The sub-ledger and parent checks below use this
         ' unlocked snapshot.
@@ -197,26 +197,26 @@ Public NotInheritable Class SilaStoreSetupService
                 repo.Demand(cn, tx, "ChStoreSettings")
                 ' The lock is scoped to the customer parent, so guest creation under different
                 ' parents does not block.
-                SilaStoreRepository.Exec(cn, tx, "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource=@res,@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=15000; IF @r<0 THROW 51111,'STORE_SETUP_BUSY',1;", "@res", "SilaStore:GuestAccount:" & proposal.CustomerParentID.ToString(CultureInfo.InvariantCulture))
+                VelratoStoreRepository.Exec(cn, tx, "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource=@res,@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=15000; IF @r<0 THROW 51111,'STORE_SETUP_BUSY',1;", "@res", "SilaStore:GuestAccount:" & proposal.CustomerParentID.ToString(CultureInfo.InvariantCulture))
                 ' The name is checked again under the lock, because Propose read it outside any
                 ' transaction.
-                Dim exists = SilaStoreRepository.Scalar(cn, tx, "SELECT TOP(1) TreeID FROM dbo.TblTree WHERE TreeParentID=@p AND TreeName=@n AND ISNULL(Del,0)=0", "@p", proposal.CustomerParentID, "@n", GuestAccountName)
+                Dim exists = VelratoStoreRepository.Scalar(cn, tx, "SELECT TOP(1) TreeID FROM dbo.TblTree WHERE TreeParentID=@p AND TreeName=@n AND ISNULL(Del,0)=0", "@p", proposal.CustomerParentID, "@n", GuestAccountName)
                 If exists IsNot Nothing AndAlso Not IsDBNull(exists) Then
                     tx.Commit()
                     Return Convert.ToInt64(exists)
                 End If
-                Dim parent = SilaStoreRepository.Table(cn, tx, "SELECT TreeID,TreeNum,TreeType,TreeLevel,TreeCurrID FROM dbo.TblTree WHERE TreeID=@id AND ISNULL(Del,0)=0", "@id", proposal.CustomerParentID)
+                Dim parent = VelratoStoreRepository.Table(cn, tx, "SELECT TreeID,TreeNum,TreeType,TreeLevel,TreeCurrID FROM dbo.TblTree WHERE TreeID=@id AND ISNULL(Del,0)=0", "@id", proposal.CustomerParentID)
                 If parent.Rows.Count <> 1 Then Throw New InvalidOperationException("حساب العملاء الرئيسي غير موجود في الدليل.")
                 Dim level As Long = Convert.ToInt64(parent.Rows(0)("TreeLevel")) + 1
                 ' The chart allows at most 9 levels.
                 If level > 9 Then Throw New InvalidOperationException("لا يمكن إنشاء الحساب لتجاوز الحد الأقصى لمستويات دليل الحسابات.")
                 ' لا يُنشأ حساب فرعي تحت حساب عليه قيود مباشرة.
-                If SilaStoreRepository.Scalar(cn, tx, "SELECT TOP(1) 1 FROM dbo.TblQaid WHERE TreeID=@id AND ISNULL(Del,0)<>1", "@id", proposal.CustomerParentID) IsNot Nothing Then Throw New InvalidOperationException("لا يمكن إنشاء حساب فرعي تحت حساب عليه قيود مباشرة؛ اختر حساب الضيف يدويًا.")
+                If VelratoStoreRepository.Scalar(cn, tx, "SELECT TOP(1) 1 FROM dbo.TblQaid WHERE TreeID=@id AND ISNULL(Del,0)<>1", "@id", proposal.CustomerParentID) IsNot Nothing Then Throw New InvalidOperationException("لا يمكن إنشاء حساب فرعي تحت حساب عليه قيود مباشرة؛ اختر حساب الضيف يدويًا.")
                 Dim parentNum As String = Convert.ToString(parent.Rows(0)("TreeNum"))
                 ' Ordering by length first, then text, gives numeric order for digit strings, so
                 ' 1210 beats 129. UPDLOCK,HOLDLOCK keeps the sibling range locked until commit, so
                 ' no concurrent insert can take the same next number.
-                Dim maxNum = Convert.ToString(SilaStoreRepository.Scalar(cn, tx, "SELECT TOP(1) TreeNum FROM dbo.TblTree WITH (UPDLOCK,HOLDLOCK) WHERE TreeParentID=@id AND ISNULL(TreeNum,N'')<>N'' ORDER BY LEN(TreeNum) DESC,TreeNum DESC", "@id", proposal.CustomerParentID))
+                Dim maxNum = Convert.ToString(VelratoStoreRepository.Scalar(cn, tx, "SELECT TOP(1) TreeNum FROM dbo.TblTree WITH (UPDLOCK,HOLDLOCK) WHERE TreeParentID=@id AND ISNULL(TreeNum,N'')<>N'' ORDER BY LEN(TreeNum) DESC,TreeNum DESC", "@id", proposal.CustomerParentID))
                 Dim suffix As String = "1"
                 If maxNum <> "" Then
                     If Not maxNum.StartsWith(parentNum, StringComparison.Ordinal) Then Throw New InvalidOperationException("ترقيم الحسابات تحت حساب العملاء غير متوافق؛ اختر حساب الضيف يدويًا.")
@@ -232,14 +232,14 @@ Public NotInheritable Class SilaStoreSetupService
                 End If
                 Dim uniqueNum As String = parentNum & suffix
                 ' The number must be unique across the whole tree, not just among the siblings.
-                If Convert.ToInt32(SilaStoreRepository.Scalar(cn, tx, "SELECT COUNT(*) FROM dbo.TblTree WHERE TreeNum=@num", "@num", uniqueNum)) <> 0 Then Throw New InvalidOperationException("رقم الحساب المقترح مستخدم في الدليل: " & uniqueNum)
+                If Convert.ToInt32(VelratoStoreRepository.Scalar(cn, tx, "SELECT COUNT(*) FROM dbo.TblTree WHERE TreeNum=@num", "@num", uniqueNum)) <> 0 Then Throw New InvalidOperationException("رقم الحساب المقترح مستخدم في الدليل: " & uniqueNum)
                 Dim currency = parent.Rows(0)("TreeCurrID")
                 ' A missing or non-positive parent currency falls back to the program setting. If
                 ' that is also missing, NULL is stored.
                 If IsDBNull(currency) OrElse Convert.ToInt64(currency) <= 0 Then
-                    currency = SilaStoreRepository.Scalar(cn, tx, "SELECT TOP(1) CurrID FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0")
+                    currency = VelratoStoreRepository.Scalar(cn, tx, "SELECT TOP(1) CurrID FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0")
                 End If
-                createdID = Convert.ToInt64(SilaStoreRepository.Scalar(cn, tx, "DECLARE @created TABLE(ID bigint); INSERT dbo.TblTree(TreeParentID,TreeNum,TreeNumDoted,TreeName,TreeType,TreeLevel,TreeMelsavel,MelsavelFirstMa,MelsavelFirstDa,TreeCurrID,TreeCostID,HideTree,IsMa,IsDa,SaveUser,SaveDate,SaveTime,Del) OUTPUT INSERTED.TreeID INTO @created VALUES(@parent,@num,@dotted,@name,@type,@level,0,0,0,@currency,0,0,1,1,@user,CONVERT(date,SYSDATETIME()),CONVERT(time(7),SYSDATETIME()),0); SELECT ID FROM @created;",
+                createdID = Convert.ToInt64(VelratoStoreRepository.Scalar(cn, tx, "DECLARE @created TABLE(ID bigint); INSERT dbo.TblTree(TreeParentID,TreeNum,TreeNumDoted,TreeName,TreeType,TreeLevel,TreeMelsavel,MelsavelFirstMa,MelsavelFirstDa,TreeCurrID,TreeCostID,HideTree,IsMa,IsDa,SaveUser,SaveDate,SaveTime,Del) OUTPUT INSERTED.TreeID INTO @created VALUES(@parent,@num,@dotted,@name,@type,@level,0,0,0,@currency,0,0,1,1,@user,CONVERT(date,SYSDATETIME()),CONVERT(time(7),SYSDATETIME()),0); SELECT ID FROM @created;",
                     "@parent", proposal.CustomerParentID, "@num", uniqueNum, "@dotted", parentNum & "-" & suffix, "@name", GuestAccountName,
                     "@type", Convert.ToString(parent.Rows(0)("TreeType")), "@level", level, "@currency", If(currency Is Nothing, DBNull.Value, currency), "@user", repo.Actor))
                 repo.Audit(cn, tx, "setup_guest_account", createdID.ToString(CultureInfo.InvariantCulture))

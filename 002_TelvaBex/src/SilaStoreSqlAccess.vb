@@ -25,10 +25,10 @@ Public NotInheritable Class SilaStoreSqlAccess
         Public Property Verified As Boolean
     End Class
 
-    Public Shared Function Inspect(repo As SilaStoreRepository) As Info
+    Public Shared Function Inspect(repo As VelratoStoreRepository) As Info
         Dim value As New Info()
         Using cn = repo.Open()
-            Dim props = SilaStoreRepository.Table(cn, Nothing, "SELECT CONVERT(nvarchar(128),SERVERPROPERTY('MachineName')) M," &
+            Dim props = VelratoStoreRepository.Table(cn, Nothing, "SELECT CONVERT(nvarchar(128),SERVERPROPERTY('MachineName')) M," &
                 "CONVERT(nvarchar(128),SERVERPROPERTY('InstanceName')) I,CONVERT(int,SERVERPROPERTY('IsIntegratedSecurityOnly')) Integ," &
                 "DB_NAME() Db,ISNULL(IS_SRVROLEMEMBER('sysadmin'),0)+ISNULL(IS_SRVROLEMEMBER('securityadmin'),0) CanLogin").Rows(0)
             value.Server = Convert.ToString(props("M"))
@@ -37,19 +37,19 @@ Public NotInheritable Class SilaStoreSqlAccess
             value.Database = Convert.ToString(props("Db"))
             ' A NULL role check counts as 0. Membership in either server role is enough, otherwise
             ' the ALTER ANY LOGIN permission is.
-            value.CanCreateLogin = Convert.ToInt32(props("CanLogin")) > 0 OrElse Convert.ToInt32(SilaStoreRepository.Scalar(cn, Nothing, "SELECT ISNULL(HAS_PERMS_BY_NAME(NULL,NULL,'ALTER ANY LOGIN'),0)")) = 1
+            value.CanCreateLogin = Convert.ToInt32(props("CanLogin")) > 0 OrElse Convert.ToInt32(VelratoStoreRepository.Scalar(cn, Nothing, "SELECT ISNULL(HAS_PERMS_BY_NAME(NULL,NULL,'ALTER ANY LOGIN'),0)")) = 1
             Try
                 ' This is NULL for connections that are not over TCP, so Port stays 0.
-                Dim port = SilaStoreRepository.Scalar(cn, Nothing, "SELECT local_tcp_port FROM sys.dm_exec_connections WHERE session_id=@@SPID")
+                Dim port = VelratoStoreRepository.Scalar(cn, Nothing, "SELECT local_tcp_port FROM sys.dm_exec_connections WHERE session_id=@@SPID")
                 If port IsNot Nothing AndAlso Not IsDBNull(port) Then value.Port = Convert.ToInt32(port)
             Catch ex As SqlException
                 value.Port = 0
             End Try
             ' منفذ الاستماع الفعلي من سجل التكوين. الاستعلام السابق يعطي الرقم فقط في الاتصالات عبر TCP.
             Try
-                Dim cfg = Convert.ToString(SilaStoreRepository.Scalar(cn, Nothing,
+                Dim cfg = Convert.ToString(VelratoStoreRepository.Scalar(cn, Nothing,
                     "DECLARE @v nvarchar(100); EXEC master.dbo.xp_instance_regread N'HKEY_LOCAL_MACHINE', N'Software\Microsoft\MSSQLServer\MSSQLServer\SuperSocketNetLib\Tcp\IPAll', N'TcpPort', @v OUTPUT; SELECT @v"))
-                Dim dyn = Convert.ToString(SilaStoreRepository.Scalar(cn, Nothing,
+                Dim dyn = Convert.ToString(VelratoStoreRepository.Scalar(cn, Nothing,
                     "DECLARE @v nvarchar(100); EXEC master.dbo.xp_instance_regread N'HKEY_LOCAL_MACHINE', N'Software\Microsoft\MSSQLServer\MSSQLServer\SuperSocketNetLib\Tcp\IPAll', N'TcpDynamicPorts', @v OUTPUT; SELECT @v"))
                 Dim n As Integer
                 ' The registry values are used only when the session gave no port. The static port
@@ -58,7 +58,7 @@ Public NotInheritable Class SilaStoreSqlAccess
                 If value.Port = 0 AndAlso Integer.TryParse(dyn, n) AndAlso n > 0 Then value.Port = n
                 ' Dynamic means no static port is set and the dynamic value is set and not "0".
                 value.DynamicPort = String.IsNullOrWhiteSpace(cfg) AndAlso Not String.IsNullOrWhiteSpace(dyn) AndAlso dyn.Trim() <> "0"
-                Dim tcp = SilaStoreRepository.Scalar(cn, Nothing,
+                Dim tcp = VelratoStoreRepository.Scalar(cn, Nothing,
                     "DECLARE @v int; EXEC master.dbo.xp_instance_regread N'HKEY_LOCAL_MACHINE', N'Software\Microsoft\MSSQLServer\MSSQLServer\SuperSocketNetLib\Tcp', N'Enabled', @v OUTPUT; SELECT @v")
                 value.TcpDisabled = tcp IsNot Nothing AndAlso Not IsDBNull(tcp) AndAlso Convert.ToInt32(tcp) = 0
                 ' Clearing the port makes ConnectionText fall back to the instance name.
@@ -69,11 +69,11 @@ Public NotInheritable Class SilaStoreSqlAccess
             Try
                 ' Counts only enabled SQL-authentication logins in the connector role, matched by
                 ' sid. An error gives 0.
-                value.ConnectorMembers = Convert.ToInt32(SilaStoreRepository.Scalar(cn, Nothing, "SELECT COUNT(*) FROM sys.database_role_members m JOIN sys.database_principals r ON r.principal_id=m.role_principal_id JOIN sys.database_principals u ON u.principal_id=m.member_principal_id JOIN sys.server_principals l ON l.sid=u.sid WHERE r.name=N'sila_store_connector' AND l.is_disabled=0 AND l.type=N'S'"))
+                value.ConnectorMembers = Convert.ToInt32(VelratoStoreRepository.Scalar(cn, Nothing, "SELECT COUNT(*) FROM sys.database_role_members m JOIN sys.database_principals r ON r.principal_id=m.role_principal_id JOIN sys.database_principals u ON u.principal_id=m.member_principal_id JOIN sys.server_principals l ON l.sid=u.sid WHERE r.name=N'sila_store_connector' AND l.is_disabled=0 AND l.type=N'S'"))
             Catch ex As SqlException
                 value.ConnectorMembers = 0
             End Try
-            If SilaStoreRepository.Ready(cn) AndAlso SilaStoreRepository.HasV2(cn, Nothing) Then value.LoginName = Convert.ToString(SilaStoreRepository.Scalar(cn, Nothing, "SELECT ISNULL(SqlLoginName,N'') FROM sila_store.Settings WHERE Id=1"))
+            If VelratoStoreRepository.Ready(cn) AndAlso VelratoStoreRepository.HasV2(cn, Nothing) Then value.LoginName = Convert.ToString(VelratoStoreRepository.Scalar(cn, Nothing, "SELECT ISNULL(SqlLoginName,N'') FROM sila_store.Settings WHERE Id=1"))
         End Using
         Return value
     End Function
@@ -126,7 +126,7 @@ Public NotInheritable Class SilaStoreSqlAccess
         Return New String(items.ToArray())
     End Function
 
-    Public Shared Function CreateOrReset(repo As SilaStoreRepository, login As String) As Account
+    Public Shared Function CreateOrReset(repo As VelratoStoreRepository, login As String) As Account
         If Not ValidLoginName(login) Then Throw New InvalidOperationException("اسم الدخول يبدأ بحرف إنجليزي ويحتوي حروفًا إنجليزية وأرقامًا وشرطة سفلية فقط.")
         ' The plain password exists only in the returned Account. Script writes a placeholder
         ' instead.
@@ -136,12 +136,12 @@ Public NotInheritable Class SilaStoreSqlAccess
             repo.Demand(cn, Nothing, "BarSecurity")
             ' This fails before any login is created, because ALTER ROLE ADD MEMBER needs the role
             ' to exist.
-            If IsDBNull(SilaStoreRepository.Scalar(cn, Nothing, "SELECT DATABASE_PRINCIPAL_ID(N'sila_store_connector')")) Then Throw New InvalidOperationException("دور المتجر غير موجود؛ نفّذ «تهيئة المتجر» أولًا.")
+            If IsDBNull(VelratoStoreRepository.Scalar(cn, Nothing, "SELECT DATABASE_PRINCIPAL_ID(N'sila_store_connector')")) Then Throw New InvalidOperationException("دور المتجر غير موجود؛ نفّذ «تهيئة المتجر» أولًا.")
             ' Order matters: the login first, then the database user bound to it, then the role
             ' membership. Running this again only changes the password, rebinds an existing user
             ' of that name to the login and skips a role membership that already exists. QUOTENAME
             ' doubles quotes in the 24-character password.
-            SilaStoreRepository.Exec(cn, Nothing,
+            VelratoStoreRepository.Exec(cn, Nothing,
                 "DECLARE @sql nvarchar(max);" &
                 "IF SUSER_ID(@login) IS NULL SET @sql=N'CREATE LOGIN '+QUOTENAME(@login)+N' WITH PASSWORD='+QUOTENAME(@pwd,'''')+N', CHECK_POLICY=ON, CHECK_EXPIRATION=OFF, DEFAULT_DATABASE='+QUOTENAME(DB_NAME()) " &
                 "ELSE SET @sql=N'ALTER LOGIN '+QUOTENAME(@login)+N' WITH PASSWORD='+QUOTENAME(@pwd,'''')+N', CHECK_EXPIRATION=OFF'; EXEC(@sql);" &
@@ -154,7 +154,7 @@ Public NotInheritable Class SilaStoreSqlAccess
             Try
                 ' The probe runs as the login itself. The UPDATE uses WHERE 1=0, so it changes no
                 ' rows but still needs UPDATE permission.
-                Dim check = SilaStoreRepository.Table(cn, Nothing,
+                Dim check = VelratoStoreRepository.Table(cn, Nothing,
                     "DECLARE @read int=0,@denied int=0,@cat int=1; EXECUTE AS LOGIN=@login;" &
                     "BEGIN TRY SELECT TOP(1) @read=1 FROM sila_store.v1_products; SET @read=1; END TRY BEGIN CATCH SET @read=-ERROR_NUMBER(); END CATCH;" &
                     "IF OBJECT_ID(N'dbo.TblItemCategory') IS NOT NULL BEGIN BEGIN TRY SELECT TOP(1) @cat=1 FROM dbo.TblItemCategory; END TRY BEGIN CATCH SET @cat=-ERROR_NUMBER(); END CATCH; END;" &
@@ -167,8 +167,8 @@ Public NotInheritable Class SilaStoreSqlAccess
             Catch ex As SqlException
                 value.Verified = False
             End Try
-            If SilaStoreRepository.HasV2(cn, Nothing) Then SilaStoreRepository.Exec(cn, Nothing, "UPDATE sila_store.Settings SET SqlLoginName=@l,SqlLoginCreatedUtc=SYSUTCDATETIME() WHERE Id=1", "@l", login)
-            SilaStoreRepository.LogTo(cn, Nothing, "info", "sql", "login_ready", "حساب SQL للمتجر جاهز: " & login & If(value.Verified, " (يقرأ الكتالوج ولا يكتب في الفواتير)", ""), Nothing, repo.Actor)
+            If VelratoStoreRepository.HasV2(cn, Nothing) Then VelratoStoreRepository.Exec(cn, Nothing, "UPDATE sila_store.Settings SET SqlLoginName=@l,SqlLoginCreatedUtc=SYSUTCDATETIME() WHERE Id=1", "@l", login)
+            VelratoStoreRepository.LogTo(cn, Nothing, "info", "sql", "login_ready", "حساب SQL للمتجر جاهز: " & login & If(value.Verified, " (يقرأ الكتالوج ولا يكتب في الفواتير)", ""), Nothing, repo.Actor)
             repo.Audit(cn, Nothing, "sql_login", login)
         End Using
         Return value

@@ -107,7 +107,7 @@ Dim posted = If(scopeCTE = "", "", "WITH " & scopeCTE.TrimEnd(" "c, ","c) & " ")
 "COALESCE(v.TreeID_3,t.TreeID) TreeID_3,COALESCE(v.TreeName_3,t.TreeName) TreeName_3,COALESCE(p.TreeNum,t.TreeNum) TreeNum_3 " &
 "FROM dbo.TblTree t WITH(HOLDLOCK) OUTER APPLY(SELECT TOP(1) TreeID_3,TreeName_3 FROM dbo.ViewTree v WHERE v.TreeID=t.TreeID ORDER BY TreeID_3) v " &
 "LEFT JOIN dbo.TblTree p ON p.TreeID=v.TreeID_3" & If(treeID = 0, "", " WHERE t.TreeID=@TreeID OR t.TreeID IN(SELECT TreeID FROM Scope) OPTION(MAXRECURSION 100)")
-Dim catalog = SilaStoreRepository.Table(connection, transaction, posted, "@TreeID", treeID)
+Dim catalog = VelratoStoreRepository.Table(connection, transaction, posted, "@TreeID", treeID)
 Dim nodes = New Dictionary(Of Long, DataRow)()
 For Each row As DataRow In catalog.Rows : nodes.Add(CLng(row("TreeID")), row) : Next
 If includeZero Then
@@ -150,7 +150,7 @@ For Each row As DataRow In result.Rows
         row("TreeParentID") = node("TreeParentID")
         row("TreeLevel") = node("TreeLevel")
     ElseIf level = 3 Then
-        Dim fallback = SilaStoreRepository.Table(connection, transaction, "SELECT TreeParentID,TreeLevel FROM dbo.TblTree WITH(HOLDLOCK) WHERE TreeID=@id", "@id", CLng(row("TreeID")))
+        Dim fallback = VelratoStoreRepository.Table(connection, transaction, "SELECT TreeParentID,TreeLevel FROM dbo.TblTree WITH(HOLDLOCK) WHERE TreeID=@id", "@id", CLng(row("TreeID")))
         If fallback.Rows.Count = 1 Then row("TreeParentID") = fallback.Rows(0)("TreeParentID") : row("TreeLevel") = fallback.Rows(0)("TreeLevel")
     End If
 Next

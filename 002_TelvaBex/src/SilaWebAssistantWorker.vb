@@ -74,7 +74,7 @@ Public NotInheritable Class SilaWebAssistantWorker
     '''' هل جداول المساعد وأعمدته منشأة على قاعدة الشركة؟
     Friend Shared Function IsInstalled(c As SqlConnection) As Boolean
         ' Returns 1 only when both tables and the LastAssistantUtc column exist.
-        Dim v = SilaStoreRepository.Scalar(c, Nothing, "SELECT CASE WHEN OBJECT_ID(N'sila_web.AssistantTurn',N'U') IS NOT NULL AND OBJECT_ID(N'sila_web.AssistantLease',N'U') IS NOT NULL AND COL_LENGTH(N'sila_web.Settings',N'LastAssistantUtc') IS NOT NULL THEN 1 ELSE 0 END")
+        Dim v = VelratoStoreRepository.Scalar(c, Nothing, "SELECT CASE WHEN OBJECT_ID(N'sila_web.AssistantTurn',N'U') IS NOT NULL AND OBJECT_ID(N'sila_web.AssistantLease',N'U') IS NOT NULL AND COL_LENGTH(N'sila_web.Settings',N'LastAssistantUtc') IS NOT NULL THEN 1 ELSE 0 END")
         Return v IsNot Nothing AndAlso Convert.ToInt32(v) = 1
     End Function
 
@@ -90,11 +90,11 @@ Public NotInheritable Class SilaWebAssistantWorker
         Using c = New SqlConnection(connection)
             c.Open()
             If computed Is Nothing Then
-                SilaStoreRepository.Exec(c, Nothing, "UPDATE sila_web.Settings SET LastAssistantUtc=SYSUTCDATETIME() WHERE Id=1")
-                Dim stored = SilaStoreRepository.Scalar(c, Nothing, "SELECT AssistantState FROM sila_web.Settings WHERE Id=1")
+                VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.Settings SET LastAssistantUtc=SYSUTCDATETIME() WHERE Id=1")
+                Dim stored = VelratoStoreRepository.Scalar(c, Nothing, "SELECT AssistantState FROM sila_web.Settings WHERE Id=1")
                 Return If(stored Is Nothing OrElse IsDBNull(stored), "ready", Convert.ToString(stored))
             End If
-            SilaStoreRepository.Exec(c, Nothing, "UPDATE sila_web.Settings SET LastAssistantUtc=SYSUTCDATETIME(),AssistantState=@s WHERE Id=1", "@s", computed)
+            VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.Settings SET LastAssistantUtc=SYSUTCDATETIME(),AssistantState=@s WHERE Id=1", "@s", computed)
             ' لقطة الحصة تُكتب مع النبض نفسه
             WriteQuotaSnapshot(c, LastQuota)
             Return computed
@@ -110,7 +110,7 @@ Public NotInheritable Class SilaWebAssistantWorker
         Try
             ' The UPDATE runs through sp_executesql so it is compiled only after COL_LENGTH
             ' confirms that the quota columns exist. An empty scope is stored as NULL.
-            SilaStoreRepository.Exec(c, Nothing, "IF COL_LENGTH(N'sila_web.Settings',N'AssistantQuotaScope') IS NOT NULL " &
+            VelratoStoreRepository.Exec(c, Nothing, "IF COL_LENGTH(N'sila_web.Settings',N'AssistantQuotaScope') IS NOT NULL " &
                 "EXEC sys.sp_executesql N'UPDATE sila_web.Settings SET AssistantQuotaTier=@t,AssistantDayLimitUsd=@dl,AssistantDayUsedUsd=@du,AssistantMonthLimitUsd=@ml,AssistantMonthUsedUsd=@mu,AssistantQuotaScope=NULLIF(@sc,'''') WHERE Id=1',N'@t varchar(10),@dl decimal(12,4),@du decimal(12,4),@ml decimal(12,4),@mu decimal(12,4),@sc varchar(10)',@t=@t,@dl=@dl,@du=@du,@ml=@ml,@mu=@mu,@sc=@sc",
                 "@t", snapshot.Limits.Tier, "@dl", Decimal.Round(snapshot.Limits.DailyUsd, 4), "@du", Decimal.Round(snapshot.DayCostUsd, 4),
                 "@ml", Decimal.Round(snapshot.Limits.MonthlyUsd, 4), "@mu", Decimal.Round(snapshot.MonthCostUsd, 4), "@sc", If(snapshot.BlockedScope, ""))
@@ -149,7 +149,7 @@ Public NotInheritable Class SilaWebAssistantWorker
         Try
             Using c = New SqlConnection(connection)
                 c.Open()
-                Dim v = SilaStoreRepository.Scalar(c, Nothing, "SELECT Context FROM sila_web.AssistantTurn WHERE TurnID=@id", "@id", turnId)
+                Dim v = VelratoStoreRepository.Scalar(c, Nothing, "SELECT Context FROM sila_web.AssistantTurn WHERE TurnID=@id", "@id", turnId)
                 Return If(v Is Nothing OrElse IsDBNull(v), "", Convert.ToString(v))
             End Using
         Catch
@@ -166,7 +166,7 @@ Public NotInheritable Class SilaWebAssistantWorker
             c.Open()
             ' Only the first call finds ActionsConsumedUtc NULL on a done turn, so a repeated
             ' action gets 0 rows and is rejected as a replay.
-            Using cmd = SilaStoreRepository.Cmd(c, Nothing, "UPDATE sila_web.AssistantTurn SET ActionsConsumedUtc=SYSUTCDATETIME() WHERE TurnID=@s AND ActionsConsumedUtc IS NULL AND State='done'", "@s", CType(source, Guid))
+            Using cmd = VelratoStoreRepository.Cmd(c, Nothing, "UPDATE sila_web.AssistantTurn SET ActionsConsumedUtc=SYSUTCDATETIME() WHERE TurnID=@s AND ActionsConsumedUtc IS NULL AND State='done'", "@s", CType(source, Guid))
                 Return cmd.ExecuteNonQuery() = 1
             End Using
         End Using
@@ -178,13 +178,13 @@ Public NotInheritable Class SilaWebAssistantWorker
             c.Open()
             ' Turns left in processing for more than 5 minutes, or in pending for more than 3
             ' minutes, are closed as WEB_ASSISTANT_TIMEOUT. Both updates run on every tick.
-            SilaStoreRepository.Exec(c, Nothing, "UPDATE sila_web.AssistantTurn SET State='failed',ErrorCode='WEB_ASSISTANT_TIMEOUT',DoneUtc=SYSUTCDATETIME() WHERE State='processing' AND StartedUtc<DATEADD(minute,-5,SYSUTCDATETIME()); " &
+            VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.AssistantTurn SET State='failed',ErrorCode='WEB_ASSISTANT_TIMEOUT',DoneUtc=SYSUTCDATETIME() WHERE State='processing' AND StartedUtc<DATEADD(minute,-5,SYSUTCDATETIME()); " &
                     "UPDATE sila_web.AssistantTurn SET State='failed',ErrorCode='WEB_ASSISTANT_TIMEOUT',DoneUtc=SYSUTCDATETIME() WHERE State='pending' AND ReceivedUtc<DATEADD(minute,-3,SYSUTCDATETIME());")
             If (DateTime.UtcNow - lastSweepUtc).TotalMinutes >= 60 Then
                 ' Each hourly pass deletes at most 500 rows per table, and any older rows wait for
                 ' the next pass. The attachment table is optional.
-                SilaStoreRepository.Exec(c, Nothing, "IF OBJECT_ID(N'sila_web.AssistantAttachment',N'U') IS NOT NULL DELETE TOP(500) FROM sila_web.AssistantAttachment WHERE ExpiresUtc<SYSUTCDATETIME();")
-                SilaStoreRepository.Exec(c, Nothing, "DELETE TOP(500) FROM sila_web.AssistantTurn WHERE ReceivedUtc<DATEADD(day,-30,SYSUTCDATETIME());")
+                VelratoStoreRepository.Exec(c, Nothing, "IF OBJECT_ID(N'sila_web.AssistantAttachment',N'U') IS NOT NULL DELETE TOP(500) FROM sila_web.AssistantAttachment WHERE ExpiresUtc<SYSUTCDATETIME();")
+                VelratoStoreRepository.Exec(c, Nothing, "DELETE TOP(500) FROM sila_web.AssistantTurn WHERE ReceivedUtc<DATEADD(day,-30,SYSUTCDATETIME());")
                 ' ملفّات PDF المؤقتة تُمسح بعد يوم
                 SweepPdfResults()
                 ' The timestamp is set only after the deletes succeed, so a failed cleanup is
@@ -220,7 +220,7 @@ Public NotInheritable Class SilaWebAssistantWorker
             ' Renewal needs the same token, a lease that has not yet expired, and
             ' Settings.Enabled=1. A turn that runs past the two-minute expiry cannot renew,
             ' because another machine may have taken the row by then.
-            Using cmd = SilaStoreRepository.Cmd(c, Nothing, "UPDATE sila_web.AssistantLease SET UntilUtc=DATEADD(minute,2,SYSUTCDATETIME()) WHERE Id=1 AND Token=@t AND UntilUtc>SYSUTCDATETIME() AND EXISTS(SELECT 1 FROM sila_web.Settings WHERE Enabled=1)", "@t", lease)
+            Using cmd = VelratoStoreRepository.Cmd(c, Nothing, "UPDATE sila_web.AssistantLease SET UntilUtc=DATEADD(minute,2,SYSUTCDATETIME()) WHERE Id=1 AND Token=@t AND UntilUtc>SYSUTCDATETIME() AND EXISTS(SELECT 1 FROM sila_web.Settings WHERE Enabled=1)", "@t", lease)
                 ' This exception leaves TickAsync, and the loop in Start handles it like
                 ' cancellation and exits the while.
                 If cmd.ExecuteNonQuery() <> 1 Then Throw New OperationCanceledException()
@@ -246,13 +246,13 @@ Public NotInheritable Class SilaWebAssistantWorker
             If Not SilaWebRepository.Ready(c, Nothing) OrElse Not IsInstalled(c) Then
                 LastState = "سيلا AI غير جاهز لهذه الشركة بعد؛ يحدّث سيلا قاعدة البيانات تلقائيًا عند الدخول على الجهاز الرئيسي، أو اضغط «تشغيل سيلا ويب»." : Return 15
             End If
-            Dim enabled = SilaStoreRepository.Scalar(c, Nothing, "SELECT Enabled FROM sila_web.Settings WHERE Id=1")
+            Dim enabled = VelratoStoreRepository.Scalar(c, Nothing, "SELECT Enabled FROM sila_web.Settings WHERE Id=1")
             ' A NULL Enabled is treated as disabled.
             If enabled Is Nothing OrElse IsDBNull(enabled) OrElse Not CBool(enabled) Then LastState = "سيلا ويب معطل لهذه الشركة" : Return 15
             ' The lease row is taken only when it is empty or expired, so one row affected means
             ' this machine alone holds it for two minutes. Zero rows means another machine holds
             ' it, and the one-second return makes the next try come soon.
-            Using lockCommand = SilaStoreRepository.Cmd(c, Nothing, "UPDATE sila_web.AssistantLease SET Token=@t,UntilUtc=DATEADD(minute,2,SYSUTCDATETIME()) WHERE Id=1 AND (UntilUtc IS NULL OR UntilUtc<SYSUTCDATETIME())", "@t", lease)
+            Using lockCommand = VelratoStoreRepository.Cmd(c, Nothing, "UPDATE sila_web.AssistantLease SET Token=@t,UntilUtc=DATEADD(minute,2,SYSUTCDATETIME()) WHERE Id=1 AND (UntilUtc IS NULL OR UntilUtc<SYSUTCDATETIME())", "@t", lease)
                 If lockCommand.ExecuteNonQuery() <> 1 Then LastState = "يعمل سيلا AI على جهاز آخر" : Return 1
             End Using
         End Using
@@ -285,7 +285,7 @@ Public NotInheritable Class SilaWebAssistantWorker
             Using c = New SqlConnection(connection)
                 ' The release matches our token only, so a lease that another machine has taken
                 ' over is left as it is.
-                c.Open() : SilaStoreRepository.Exec(c, Nothing, "UPDATE sila_web.AssistantLease SET Token=NULL,UntilUtc=NULL WHERE Id=1 AND Token=@t", "@t", lease)
+                c.Open() : VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.AssistantLease SET Token=NULL,UntilUtc=NULL WHERE Id=1 AND Token=@t", "@t", lease)
             End Using
         End Try
     End Function
@@ -295,7 +295,7 @@ Public NotInheritable Class SilaWebAssistantWorker
         Using c = New SqlConnection(connection)
             c.Open()
             '''' التسلّم: أقدم رسالة معلّقة تُحجز ذرياً وتنتقل إلى «processing»
-            Dim table = SilaStoreRepository.Table(c, Nothing, "SET TRANSACTION ISOLATION LEVEL READ COMMITTED; " &
+            Dim table = VelratoStoreRepository.Table(c, Nothing, "SET TRANSACTION ISOLATION LEVEL READ COMMITTED; " &
                 ";WITH j AS(SELECT TOP(1) * FROM sila_web.AssistantTurn WITH(UPDLOCK,READPAST,ROWLOCK) " &
                 "WHERE State='pending' ORDER BY ReceivedUtc) " &
                 "UPDATE j SET State='processing',StartedUtc=SYSUTCDATETIME() " &
@@ -335,10 +335,10 @@ Public NotInheritable Class SilaWebAssistantWorker
             If result.Succeeded Then
                 ' The State='processing' guard drops a late result for a turn that Sweep has
                 ' already failed as a timeout.
-                SilaStoreRepository.Exec(c, Nothing, "UPDATE sila_web.AssistantTurn SET State='done',Reply=@r,ActionKeys=NULLIF(@k,N''),ErrorCode=NULL,LatencyMs=@l,CostUsd=@cost,DoneUtc=SYSUTCDATETIME() WHERE TurnID=@id AND State='processing'", "@r", result.ReplyJson, "@k", result.ActionKeys, "@l", result.LatencyMs, "@cost", result.CostUsd, "@id", turnId)
+                VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.AssistantTurn SET State='done',Reply=@r,ActionKeys=NULLIF(@k,N''),ErrorCode=NULL,LatencyMs=@l,CostUsd=@cost,DoneUtc=SYSUTCDATETIME() WHERE TurnID=@id AND State='processing'", "@r", result.ReplyJson, "@k", result.ActionKeys, "@l", result.LatencyMs, "@cost", result.CostUsd, "@id", turnId)
             Else
                 ' An empty error code is stored as WEB_ASSISTANT_FAILED.
-                SilaStoreRepository.Exec(c, Nothing, "UPDATE sila_web.AssistantTurn SET State='failed',ErrorCode=@e,LatencyMs=@l,DoneUtc=SYSUTCDATETIME() WHERE TurnID=@id AND State='processing'", "@e", If(String.IsNullOrEmpty(result.ErrorCode), "WEB_ASSISTANT_FAILED", result.ErrorCode), "@l", result.LatencyMs, "@id", turnId)
+                VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.AssistantTurn SET State='failed',ErrorCode=@e,LatencyMs=@l,DoneUtc=SYSUTCDATETIME() WHERE TurnID=@id AND State='processing'", "@e", If(String.IsNullOrEmpty(result.ErrorCode), "WEB_ASSISTANT_FAILED", result.ErrorCode), "@l", result.LatencyMs, "@id", turnId)
             End If
         End Using
         ' The daily counter resets on the first turn of a new local day.

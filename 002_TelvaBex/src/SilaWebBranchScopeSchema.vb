@@ -53,7 +53,7 @@ Friend NotInheritable Class SilaWebBranchScopeSchema
     Friend Shared Sub ApplyAfterWebUpgrade(connection As SqlConnection, transaction As SqlTransaction)
         For Each resource As String In Resources
             For Each sql As String In SilaWebRepository.SplitBatches(ReadScript(resource))
-                SilaStoreRepository.Exec(connection, transaction, sql)
+                VelratoStoreRepository.Exec(connection, transaction, sql)
             Next
         Next
     End Sub

@@ -52,7 +52,7 @@ Friend NotInheritable Class SilaWebNativeReadScope
         Try
             ' The OBJECT_ID guard lets this run before the upgrade scripts have created the
             ' table.
-            Dim rawEpoch As Object = SilaStoreRepository.Scalar(connection, Nothing, "IF OBJECT_ID(N'sila_web.NativeReadEpoch',N'U') IS NOT NULL SELECT Epoch FROM sila_web.NativeReadEpoch WHERE ID=1")
+            Dim rawEpoch As Object = VelratoStoreRepository.Scalar(connection, Nothing, "IF OBJECT_ID(N'sila_web.NativeReadEpoch',N'U') IS NOT NULL SELECT Epoch FROM sila_web.NativeReadEpoch WHERE ID=1")
             If rawEpoch Is Nothing OrElse rawEpoch Is DBNull.Value Then Return Nothing
             Return New Capture() With {.UserNo = userNo, .Source = source, .Epoch = CType(rawEpoch, Guid), .Generation = SilaPermissionPriorPolicyStore.CurrentNativeGeneration(source, userNo)}
         Catch ex As Exception
@@ -71,13 +71,13 @@ Friend NotInheritable Class SilaWebNativeReadScope
         If SilaPermissionPriorPolicyStore.CurrentNativeGeneration(captured.Source, captured.UserNo) <> captured.Generation Then Exit Sub
         ' HOLDLOCK holds the user row, and below the epoch row, until commit so neither can
         ' change between check and write.
-        Dim rawInstance As Object = SilaStoreRepository.Scalar(connection, transaction, "SELECT PermissionInstanceID FROM dbo.TblUser WITH(HOLDLOCK) WHERE UserNo=@u", "@u", captured.UserNo)
+        Dim rawInstance As Object = VelratoStoreRepository.Scalar(connection, transaction, "SELECT PermissionInstanceID FROM dbo.TblUser WITH(HOLDLOCK) WHERE UserNo=@u", "@u", captured.UserNo)
         If rawInstance Is Nothing OrElse rawInstance Is DBNull.Value OrElse CType(rawInstance, Guid) <> captured.UserInstance Then Exit Sub
-        Dim rawEpoch As Object = SilaStoreRepository.Scalar(connection, transaction, "SELECT Epoch FROM sila_web.NativeReadEpoch WITH(HOLDLOCK) WHERE ID=1")
+        Dim rawEpoch As Object = VelratoStoreRepository.Scalar(connection, transaction, "SELECT Epoch FROM sila_web.NativeReadEpoch WITH(HOLDLOCK) WHERE ID=1")
         If rawEpoch Is Nothing OrElse rawEpoch Is DBNull.Value OrElse CType(rawEpoch, Guid) <> captured.Epoch Then Exit Sub
         ' All four tables are cleared for the user, so the new set replaces earlier rows
         ' rather than merging with them.
-        SilaStoreRepository.Exec(connection, transaction, "DELETE FROM sila_web.NativeReadScopeRow WHERE UserNo=@u; DELETE FROM sila_web.NativeReadResource WHERE UserNo=@u; DELETE FROM sila_web.NativeReadCapability WHERE UserNo=@u; DELETE FROM sila_web.NativeReadSync WHERE UserNo=@u;", "@u", captured.UserNo)
+        VelratoStoreRepository.Exec(connection, transaction, "DELETE FROM sila_web.NativeReadScopeRow WHERE UserNo=@u; DELETE FROM sila_web.NativeReadResource WHERE UserNo=@u; DELETE FROM sila_web.NativeReadCapability WHERE UserNo=@u; DELETE FROM sila_web.NativeReadSync WHERE UserNo=@u;", "@u", captured.UserNo)
         Using capabilityTable As New DataTable(), resourceTable As New DataTable(), scopeTable As New DataTable()
             capabilityTable.Columns.Add("UserNo", GetType(Long)) : capabilityTable.Columns.Add("PermissionKey", GetType(String)) : capabilityTable.Columns.Add("Allowed", GetType(Boolean))
             For Each item As KeyValuePair(Of String, Boolean) In capabilities
@@ -112,7 +112,7 @@ Friend NotInheritable Class SilaWebNativeReadScope
         End Using
         ' Written last in the same transaction, recording the stamps and the server and
         ' database the rows were checked against.
-        SilaStoreRepository.Exec(connection, transaction, "INSERT sila_web.NativeReadSync(UserNo,Epoch,UserInstance,NativeGeneration,SourceBinding,ServerName,DatabaseName,DatabaseID,DatabaseCreatedUtc,CheckedUtc) SELECT @u,@e,@i,@g,@s,CONVERT(nvarchar(128),SERVERPROPERTY('ServerName')),DB_NAME(),DB_ID(),create_date,SYSUTCDATETIME() FROM sys.databases WHERE database_id=DB_ID()", "@u", captured.UserNo, "@e", captured.Epoch, "@i", captured.UserInstance, "@g", captured.Generation, "@s", captured.SourceBinding)
+        VelratoStoreRepository.Exec(connection, transaction, "INSERT sila_web.NativeReadSync(UserNo,Epoch,UserInstance,NativeGeneration,SourceBinding,ServerName,DatabaseName,DatabaseID,DatabaseCreatedUtc,CheckedUtc) SELECT @u,@e,@i,@g,@s,CONVERT(nvarchar(128),SERVERPROPERTY('ServerName')),DB_NAME(),DB_ID(),create_date,SYSUTCDATETIME() FROM sys.databases WHERE database_id=DB_ID()", "@u", captured.UserNo, "@e", captured.Epoch, "@i", captured.UserInstance, "@g", captured.Generation, "@s", captured.SourceBinding)
     End Sub
 
     Private Shared Sub BulkInsert(connection As SqlConnection, transaction As SqlTransaction, table As String, data As DataTable)

@@ -151,7 +151,7 @@ Partial Public NotInheritable Class SilaWebPrints
         ' Only the owner's job in the same session and still in 'processing' is updated. @s
         ' both filters and stamps the session. Any row count other than 1 raises 51433 inside
         ' the transaction.
-        SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.PrintJob SET AiAuthorityGeneration=@g,AiPrivacyGeneration=@p,AiSessionID=@s,AiSourceKey=@source WHERE JobID=@id AND UserNo=@u AND SessionID=@s AND State='processing'; IF @@ROWCOUNT<>1 THROW 51433,'WEB_PERMISSION_DENIED',1;",
+        VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.PrintJob SET AiAuthorityGeneration=@g,AiPrivacyGeneration=@p,AiSessionID=@s,AiSourceKey=@source WHERE JobID=@id AND UserNo=@u AND SessionID=@s AND State='processing'; IF @@ROWCOUNT<>1 THROW 51433,'WEB_PERMISSION_DENIED',1;",
             "@g", stamp.Generation, "@p", stamp.PrivacyGeneration, "@s", stamp.SessionId, "@id", job("JobID"), "@u", stamp.UserNo, "@source", If(Txt(job, "Kind") = "statement" OrElse IsStatementReport(Txt(job, "ReportKey")), "native.statement", "native.catalog_report"))
     End Sub
 

@@ -140,16 +140,16 @@ Partial Public NotInheritable Class SilaWebPrints
                 ' Old tickets for this job are removed first, so re-running a job replaces its
                 ' tickets instead of adding more. Deletes, inserts and the done state commit
                 ' together.
-                SilaStoreRepository.Exec(c, tx, "DELETE FROM sila_web.PrintTicket WHERE JobID=@id", "@id", id)
+                VelratoStoreRepository.Exec(c, tx, "DELETE FROM sila_web.PrintTicket WHERE JobID=@id", "@id", id)
                 Dim n = 0
                 For Each ticket In result.Tickets
                     ' TicketNo is 1-based in ticket order.
                     n += 1
-                    SilaStoreRepository.Exec(c, tx,
+                    VelratoStoreRepository.Exec(c, tx,
                         "INSERT sila_web.PrintTicket(JobID,TicketNo,Printer,Role,Pages,Pdf) VALUES(@id,@n,@p,@r,@g,@pdf)",
                         "@id", id, "@n", n, "@p", ticket.Printer, "@r", ticket.Role, "@g", ticket.Pages, "@pdf", ticket.Pdf)
                 Next
-                SilaStoreRepository.Exec(c, tx,
+                VelratoStoreRepository.Exec(c, tx,
                     "UPDATE sila_web.PrintJob SET State='done',Json=@j,PaperName='80',ErrorCode=NULL,DoneUtc=SYSUTCDATETIME() WHERE JobID=@id",
                     "@j", body.ToString(Newtonsoft.Json.Formatting.None), "@id", id)
                 tx.Commit()
@@ -382,7 +382,7 @@ Partial Public NotInheritable Class SilaWebPrints
             c.Open()
             ' Runs without a transaction, so the flag change is saved at once, independent of
             ' the job's ticket transaction.
-            SilaStoreRepository.Exec(c, Nothing, "UPDATE  TblFatora SET FatoraPrinted=@v WHERE Del<>1 AND FatoraID=@f AND DocumentType=@s", "@v", value, "@f", documentId, "@s", sheetId)
+            VelratoStoreRepository.Exec(c, Nothing, "UPDATE  TblFatora SET FatoraPrinted=@v WHERE Del<>1 AND FatoraID=@f AND DocumentType=@s", "@v", value, "@f", documentId, "@s", sheetId)
         End Using
     End Sub
 End Class

@@ -78,7 +78,7 @@ Partial Public NotInheritable Class SilaWebPrints
             ' Serializable isolation keeps the header row and its lines in one consistent view, so
             ' the line-count check below compares two reads of the same state.
             Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
-                Dim heads As DataTable = SilaStoreRepository.Table(connection, transaction,
+                Dim heads As DataTable = VelratoStoreRepository.Table(connection, transaction,
                                                               "SELECT j.*,s.QaidDocumentSing FROM sila_web.v1_journals j JOIN dbo.TblSheet s ON s.SheetID=j.SheetID WHERE j.SheetID=@s AND j.DocumentID=@id",
                                                               New Object() {"@s", sheet, "@id", document})
                 ' Exactly one header row is accepted. A missing or duplicated document is reported
@@ -88,7 +88,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 ' The same order expression feeds ROW_NUMBER and the final ORDER BY. This keeps
                 ' GridIndex numbering in step with the printed row order.
                 Dim lineOrder As String = SilaDocumentLineOrder.OrderSql(connection, transaction, False, "q")
-                master = SilaStoreRepository.Table(connection, transaction,
+                master = VelratoStoreRepository.Table(connection, transaction,
                                                               "SELECT ROW_NUMBER() OVER(ORDER BY " & lineOrder & ") GridIndex,q.Currma,q.Currda,q.ma,q.da,q.CurrID,q.CurrSarf,q.Note,t.TreeNum+N'-'+t.TreeName TreeName," & mainAccount &
                                                               " TreeParentName,c.CurrName,CONVERT(nvarchar(30),co.TreeCostID)+N'-'+co.TreeCostName TreeCostName,p.ProjectName,CONVERT(nvarchar(30),w.GarmetraAmalID)+N' - '+w.GarmetraAmalName GarmetraAmalName,q.GarmetraAmalHarakaType" &
                                                               " FROM dbo.TblQaid q LEFT JOIN dbo.TblTree t ON t.TreeID=q.TreeID" &
@@ -151,10 +151,10 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim format As VelratoNumberFormat.Snapshot
         Using connection As SqlConnection = OpenFinancialPrintConnection(cs, user)
             Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
-                Dim heads = SilaStoreRepository.Table(connection, transaction, "SELECT * FROM sila_web.v1_count_sessions WHERE SheetID=@s AND SessionID=@id", New Object() {"@s", sheet, "@id", document})
+                Dim heads = VelratoStoreRepository.Table(connection, transaction, "SELECT * FROM sila_web.v1_count_sessions WHERE SheetID=@s AND SessionID=@id", New Object() {"@s", sheet, "@id", document})
                 If heads.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_PRINT_NOT_FOUND", "")
                 head = heads.Rows(0)
-                master = SilaStoreRepository.Table(connection, transaction,
+                master = VelratoStoreRepository.Table(connection, transaction,
                              "SELECT l.ItemID,l.ItemName,l.UnitName,l.SlahiaDate,l.PhysicalKmia,l.KmiaJard,l.TreeCostName,l.Note,l.CountDate,l.CountTime," &
                              "CASE WHEN @book=1 THEN l.BookKmia END BookKmia,CASE WHEN @book=1 THEN l.Ajez END Ajez,CASE WHEN @book=1 THEN l.Zyada END Zyada," &
                              "CASE WHEN @cost=1 THEN l.ItemCost END ItemCost,CASE WHEN @cost=1 AND @book=1 THEN l.AljardQema END AljardQema" &
@@ -343,7 +343,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 connection.Open()
                 ' The first general settings row by IDNumber decides the flag. No row, or a NULL
                 ' value, means off.
-                protected_mode = Convert.ToInt32(SilaStoreRepository.Scalar(connection, Nothing,
+                protected_mode = Convert.ToInt32(VelratoStoreRepository.Scalar(connection, Nothing,
                                     "SELECT ISNULL((SELECT TOP(1) CONVERT(int,ISNULL(DocumentClassificationEnabled,0)) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber),0)",
                                     New Object() {}), CultureInfo.InvariantCulture) = 1
             End Using

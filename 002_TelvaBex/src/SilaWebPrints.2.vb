@@ -79,7 +79,7 @@ Partial Public NotInheritable Class SilaWebPrints
                         ' TreeLevel + 1, so an account at level 2 yields level 3.
                         Dim treeId = NativeReportId(args, "tree_id"), level = 0
                         If treeId > 0 Then
-                            Dim treeRows = SilaStoreRepository.Table(connection, snapshot, "SELECT TreeLevel FROM dbo.TblTree WHERE TreeID=@id AND ISNULL(Del,0)<>1", "@id", treeId)
+                            Dim treeRows = VelratoStoreRepository.Table(connection, snapshot, "SELECT TreeLevel FROM dbo.TblTree WHERE TreeID=@id AND ISNULL(Del,0)<>1", "@id", treeId)
                             ' Exactly one live row must match. A deleted or unknown account is
                             ' rejected.
                             If treeRows.Rows.Count <> 1 Then Throw New ArgumentException("الحساب غير موجود.")

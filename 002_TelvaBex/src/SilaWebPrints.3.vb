@@ -111,7 +111,7 @@ Partial Public NotInheritable Class SilaWebPrints
                     Throw New UnauthorizedAccessException("تغيرت صلاحيات الشركة.")
                 ' TOP(1) returns at most one row, so a count other than 1 means no settings row
                 ' exists.
-                Dim base = SilaStoreRepository.Table(verify, tx,
+                Dim base = VelratoStoreRepository.Table(verify, tx,
                     "SELECT TOP(1) CurrID FROM dbo.TblProgSetting " &
                     "WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber")
                 If base.Rows.Count <> 1 OrElse base.Rows(0).IsNull("CurrID") Then _
@@ -123,7 +123,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 If filterCurrency = 0 Then filterCurrency = baseCurr
                 If filterCurrency <> baseCurr AndAlso Not context.CurrencyAccess Then _
                     Throw New UnauthorizedAccessException("لا توجد صلاحية العملات.")
-                Dim cur = SilaStoreRepository.Table(verify, tx,
+                Dim cur = VelratoStoreRepository.Table(verify, tx,
                     "SELECT CurrName FROM dbo.TblCurrency WHERE CurrID=@id",
                     "@id", filterCurrency)
                 If cur.Rows.Count <> 1 Then Throw New ArgumentException("العملة غير موجودة.")
@@ -132,7 +132,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 ' The customer root must be a single positive row in TblTreeStatic. A tree_id of 0
                 ' defaults to that root.
                 If customer Then
-                    Dim rb = SilaStoreRepository.Table(verify, tx,
+                    Dim rb = VelratoStoreRepository.Table(verify, tx,
                         "SELECT TreeID_Customer FROM dbo.TblTreeStatic")
                     If rb.Rows.Count <> 1 OrElse rb.Rows(0).IsNull("TreeID_Customer") Then _
                         Throw New InvalidOperationException("حساب العملاء غير محدد.")
@@ -143,7 +143,7 @@ Partial Public NotInheritable Class SilaWebPrints
                     ' The recursive query counts treeId only if it is the customer root or one of
                     ' its descendants, so a count of 0 rejects it. Trees deeper than 100 levels
                     ' raise a SQL error instead of passing.
-                    If Convert.ToInt32(SilaStoreRepository.Scalar(verify, tx,
+                    If Convert.ToInt32(VelratoStoreRepository.Scalar(verify, tx,
                            ";WITH roots AS(SELECT TreeID FROM dbo.TblTree WHERE TreeID=@root " &
                            "UNION ALL SELECT t.TreeID FROM dbo.TblTree t JOIN roots r " &
                            "ON t.TreeParentID=r.TreeID) SELECT COUNT(*) FROM roots WHERE TreeID=@id " &
@@ -154,7 +154,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 ' A balances report with no tree_id keeps level 0 and skips the lookup. Customer
                 ' reports always reach this point with the root or a checked descendant.
                 If treeId > 0 Then
-                    Dim tr = SilaStoreRepository.Table(verify, tx,
+                    Dim tr = VelratoStoreRepository.Table(verify, tx,
                         "SELECT TreeLevel FROM dbo.TblTree WHERE TreeID=@id AND ISNULL(Del,0)<>1",
                         "@id", treeId)
                     If tr.Rows.Count <> 1 Then Throw New ArgumentException("الحساب غير موجود.")
@@ -328,7 +328,7 @@ Partial Public NotInheritable Class SilaWebPrints
             .ConnectionString = context.Source}
         Using connection As New SqlConnection(context.Source)
             connection.Open()
-            Dim actor = SilaStoreRepository.Table(connection, Nothing,
+            Dim actor = VelratoStoreRepository.Table(connection, Nothing,
                 "SELECT UserName,UserSingPath FROM dbo.TblUser WHERE UserNo=@actor",
                 "@actor", context.Actor)
             ' Actor 0 with no user row renders as the system administrator. Any other unknown
@@ -344,7 +344,7 @@ Partial Public NotInheritable Class SilaWebPrints
             End If
             ' The LEFT JOIN still returns a row when the currency record is missing, and the name
             ' is then read from a null.
-            Dim x = SilaStoreRepository.Table(connection, Nothing,
+            Dim x = VelratoStoreRepository.Table(connection, Nothing,
                 "SELECT TOP(1) p.CurrID,c.CurrName " &
                 "FROM dbo.TblProgSetting p LEFT JOIN dbo.TblCurrency c " &
                 "ON c.CurrID=p.CurrID WHERE ISNULL(p.ProgGroupNo,0)=0 " &

@@ -12,18 +12,18 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim jobId As Guid, job As DataRow
         Using c = New SqlConnection(PrintConnectionString(cs))
             c.Open()
-            SilaStoreRepository.Exec(c, Nothing, "SET TRANSACTION ISOLATION LEVEL READ COMMITTED;")
+            VelratoStoreRepository.Exec(c, Nothing, "SET TRANSACTION ISOLATION LEVEL READ COMMITTED;")
             ' Housekeeping runs before each claim. Jobs stuck in 'processing' for over 5 minutes
             ' are failed with WEB_PRINT_TIMEOUT, PDFs older than 1 hour are cleared, and rows
             ' older than 2 days are deleted at most 500 per call, which keeps each pass short.
-            SilaStoreRepository.Exec(c, Nothing, "UPDATE sila_web.PrintJob SET State='failed',ErrorCode=N'WEB_PRINT_TIMEOUT',DoneUtc=SYSUTCDATETIME() WHERE State='processing' AND CreatedUtc<DATEADD(minute,-5,SYSUTCDATETIME()); UPDATE sila_web.PrintJob SET Pdf=NULL WHERE Pdf IS NOT NULL AND CreatedUtc<DATEADD(hour,-1,SYSUTCDATETIME()); DELETE TOP(500) FROM sila_web.PrintJob WHERE CreatedUtc<DATEADD(day,-2,SYSUTCDATETIME());")
+            VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.PrintJob SET State='failed',ErrorCode=N'WEB_PRINT_TIMEOUT',DoneUtc=SYSUTCDATETIME() WHERE State='processing' AND CreatedUtc<DATEADD(minute,-5,SYSUTCDATETIME()); UPDATE sila_web.PrintJob SET Pdf=NULL WHERE Pdf IS NOT NULL AND CreatedUtc<DATEADD(hour,-1,SYSUTCDATETIME()); DELETE TOP(500) FROM sila_web.PrintJob WHERE CreatedUtc<DATEADD(day,-2,SYSUTCDATETIME());")
             ' The PrintTicket table may not exist. Wrapping the update in EXEC defers its
             ' compilation, so the batch does not fail when the table is absent.
-            SilaStoreRepository.Exec(c, Nothing, "IF OBJECT_ID(N'sila_web.PrintTicket',N'U') IS NOT NULL EXEC(N'UPDATE t SET Pdf=NULL FROM sila_web.PrintTicket t JOIN sila_web.PrintJob j ON j.JobID=t.JobID WHERE t.Pdf IS NOT NULL AND j.CreatedUtc<DATEADD(hour,-1,SYSUTCDATETIME())');")
+            VelratoStoreRepository.Exec(c, Nothing, "IF OBJECT_ID(N'sila_web.PrintTicket',N'U') IS NOT NULL EXEC(N'UPDATE t SET Pdf=NULL FROM sila_web.PrintTicket t JOIN sila_web.PrintJob j ON j.JobID=t.JobID WHERE t.Pdf IS NOT NULL AND j.CreatedUtc<DATEADD(hour,-1,SYSUTCDATETIME())');")
             ' UPDLOCK with READPAST lets several workers claim at once without taking the same row
             ' or blocking on each other. The oldest pending job flips to 'processing' in the same
             ' statement, and OUTPUT returns the claimed row.
-            Dim t = SilaStoreRepository.Table(c, Nothing, ";WITH j AS(SELECT TOP(1) * FROM sila_web.PrintJob WITH(UPDLOCK,READPAST,ROWLOCK) WHERE State='pending' ORDER BY CreatedUtc) UPDATE j SET State='processing' OUTPUT inserted.*;")
+            Dim t = VelratoStoreRepository.Table(c, Nothing, ";WITH j AS(SELECT TOP(1) * FROM sila_web.PrintJob WITH(UPDLOCK,READPAST,ROWLOCK) WHERE State='pending' ORDER BY CreatedUtc) UPDATE j SET State='processing' OUTPUT inserted.*;")
             ' False means only that nothing was pending. Every claimed job returns True, even when
             ' it fails, so the caller can keep looping.
             If t.Rows.Count = 0 Then Return False
@@ -64,7 +64,7 @@ Partial Public NotInheritable Class SilaWebPrints
                     Using tx = d.BeginTransaction(IsolationLevel.Serializable)
                         DemandUnchangedFinancialAuthority(d, tx, scope.User, authorityHash)
                         StampNativeStatementJob(d, tx, job, statementAuthority)
-                        SilaStoreRepository.Exec(d, tx, "UPDATE sila_web.PrintJob SET State='done',Json=@j,ErrorCode=NULL,DoneUtc=SYSUTCDATETIME() WHERE JobID=@id", "@j", report, "@id", jobId)
+                        VelratoStoreRepository.Exec(d, tx, "UPDATE sila_web.PrintJob SET State='done',Json=@j,ErrorCode=NULL,DoneUtc=SYSUTCDATETIME() WHERE JobID=@id", "@j", report, "@id", jobId)
                         tx.Commit()
                     End Using
                 End Using
@@ -78,10 +78,10 @@ Partial Public NotInheritable Class SilaWebPrints
                 Using tx = d.BeginTransaction(IsolationLevel.Serializable)
                     DemandUnchangedFinancialAuthority(d, tx, scope.User, authorityHash)
                     StampNativeStatementJob(d, tx, job, statementAuthority)
-                    SilaStoreRepository.Exec(d, tx, "UPDATE sila_web.PrintJob SET State='done',Pdf=@p,PaperName=@n,ErrorCode=NULL,DoneUtc=SYSUTCDATETIME() WHERE JobID=@id", "@p", pdf, "@n", paper, "@id", jobId)
+                    VelratoStoreRepository.Exec(d, tx, "UPDATE sila_web.PrintJob SET State='done',Pdf=@p,PaperName=@n,ErrorCode=NULL,DoneUtc=SYSUTCDATETIME() WHERE JobID=@id", "@p", pdf, "@n", paper, "@id", jobId)
                     ' FileName is set only when a name exists and the column is present.
                     ' sp_executesql defers compilation so older schemas do not fail.
-                    If fname <> "" Then SilaStoreRepository.Exec(d, tx, "IF COL_LENGTH('sila_web.PrintJob','FileName') IS NOT NULL EXEC sys.sp_executesql N'UPDATE sila_web.PrintJob SET FileName=@f WHERE JobID=@id',N'@f nvarchar(200),@id uniqueidentifier',@f=@f,@id=@id", "@f", fname, "@id", jobId)
+                    If fname <> "" Then VelratoStoreRepository.Exec(d, tx, "IF COL_LENGTH('sila_web.PrintJob','FileName') IS NOT NULL EXEC sys.sp_executesql N'UPDATE sila_web.PrintJob SET FileName=@f WHERE JobID=@id',N'@f nvarchar(200),@id uniqueidentifier',@f=@f,@id=@id", "@f", fname, "@id", jobId)
                     CopyPdfToShareLink(d, job, pdf, fname, tx, statementAuthority)
                     tx.Commit()
                 End Using
@@ -99,7 +99,7 @@ Partial Public NotInheritable Class SilaWebPrints
             Dim code = If(rej IsNot Nothing, rej.Code, If(TypeOf ex Is UnauthorizedAccessException, "WEB_PERMISSION_DENIED", "WEB_PRINT_FAILED_" & ex.GetType().Name))
             Using d = New SqlConnection(PrintConnectionString(cs))
                 d.Open()
-                SilaStoreRepository.Exec(d, Nothing, "UPDATE sila_web.PrintJob SET State='failed',ErrorCode=@e,DoneUtc=SYSUTCDATETIME() WHERE JobID=@id", "@e", code.Substring(0, Math.Min(150, code.Length)), "@id", jobId)
+                VelratoStoreRepository.Exec(d, Nothing, "UPDATE sila_web.PrintJob SET State='failed',ErrorCode=@e,DoneUtc=SYSUTCDATETIME() WHERE JobID=@id", "@e", code.Substring(0, Math.Min(150, code.Length)), "@id", jobId)
             End Using
         Finally
             If scope IsNot Nothing Then scope.Dispose()
@@ -116,11 +116,11 @@ Partial Public NotInheritable Class SilaWebPrints
         ' revoked, so the first completed render wins. N'''' is an empty-string literal inside the
         ' dynamic SQL.
         If job.Table.Columns.Contains("ShareLineRowNo") AndAlso Not IsDBNull(job("ShareLineRowNo")) Then
-            SilaStoreRepository.Exec(c, tx, "IF COL_LENGTH('sila_web.ShareLinkLine','Pdf') IS NOT NULL EXEC sys.sp_executesql N'UPDATE x SET Pdf=@p,FileName=CASE WHEN @f=N'''' THEN x.FileName ELSE @f END FROM sila_web.ShareLinkLine x JOIN sila_web.ShareLink l ON l.ShareLinkID=x.ShareLinkID WHERE x.ShareLinkID=@l AND x.RowNo=@r AND x.Pdf IS NULL AND l.RevokedUtc IS NULL',N'@p varbinary(max),@f nvarchar(200),@l bigint,@r int',@p=@p,@f=@f,@l=@l,@r=@r", "@p", pdf, "@f", If(fileName, ""), "@l", Convert.ToInt64(job("ShareLinkID")), "@r", Convert.ToInt32(job("ShareLineRowNo")))
+            VelratoStoreRepository.Exec(c, tx, "IF COL_LENGTH('sila_web.ShareLinkLine','Pdf') IS NOT NULL EXEC sys.sp_executesql N'UPDATE x SET Pdf=@p,FileName=CASE WHEN @f=N'''' THEN x.FileName ELSE @f END FROM sila_web.ShareLinkLine x JOIN sila_web.ShareLink l ON l.ShareLinkID=x.ShareLinkID WHERE x.ShareLinkID=@l AND x.RowNo=@r AND x.Pdf IS NULL AND l.RevokedUtc IS NULL',N'@p varbinary(max),@f nvarchar(200),@l bigint,@r int',@p=@p,@f=@f,@l=@l,@r=@r", "@p", pdf, "@f", If(fileName, ""), "@l", Convert.ToInt64(job("ShareLinkID")), "@r", Convert.ToInt32(job("ShareLineRowNo")))
         ElseIf Not CopyAuthorizedReportShare(c, tx, job, pdf, fileName, statementAuthority) AndAlso Not CopyNativeStatementShare(c, tx, job, pdf, fileName, statementAuthority) Then
             ' An empty file name keeps the stored name. Revoked links and links that already hold
             ' a PDF are left untouched.
-            SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.ShareLink SET Pdf=@p,FileName=CASE WHEN @f=N'' THEN FileName ELSE @f END WHERE ShareLinkID=@l AND RevokedUtc IS NULL AND Pdf IS NULL", "@p", pdf, "@f", If(fileName, ""), "@l", Convert.ToInt64(job("ShareLinkID")))
+            VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.ShareLink SET Pdf=@p,FileName=CASE WHEN @f=N'' THEN FileName ELSE @f END WHERE ShareLinkID=@l AND RevokedUtc IS NULL AND Pdf IS NULL", "@p", pdf, "@f", If(fileName, ""), "@l", Convert.ToInt64(job("ShareLinkID")))
         End If
 
     End Sub
@@ -142,11 +142,11 @@ Partial Public NotInheritable Class SilaWebPrints
                 End If
                 Try
                     Dim sheetID = Convert.ToInt64(job("SheetID")), documentID = Convert.ToInt64(job("DocumentID"))
-                    Dim sheetName = Convert.ToString(SilaStoreRepository.Scalar(c, Nothing, "SELECT SheetName FROM dbo.TblSheet WHERE SheetID=@s", "@s", sheetID), CultureInfo.InvariantCulture)
+                    Dim sheetName = Convert.ToString(VelratoStoreRepository.Scalar(c, Nothing, "SELECT SheetName FROM dbo.TblSheet WHERE SheetID=@s", "@s", sheetID), CultureInfo.InvariantCulture)
                     ' The server's local clock is used and split into separate date and time
                     ' columns.
                     Dim printedAt = DateTime.Now
-                    SilaStoreRepository.Exec(c, Nothing, "IF OBJECT_ID(N'dbo.TblUserHitory',N'U') IS NOT NULL INSERT dbo.TblUserHitory(DocumentType,DocumentID,HarakaType,EventDate,EventTime,HarakaWasf,UserNo,ComputerName) VALUES(@t,@d,@h,@date,@time,@w,@u,N'SilaWeb')",
+                    VelratoStoreRepository.Exec(c, Nothing, "IF OBJECT_ID(N'dbo.TblUserHitory',N'U') IS NOT NULL INSERT dbo.TblUserHitory(DocumentType,DocumentID,HarakaType,EventDate,EventTime,HarakaWasf,UserNo,ComputerName) VALUES(@t,@d,@h,@date,@time,@w,@u,N'SilaWeb')",
                      "@t", sheetID, "@d", documentID, "@h", If(kind = "invoice", "طباعة فاتورة", "طباعة إيصال"),
                      "@date", printedAt.Date, "@time", printedAt.TimeOfDay,
                      "@w", "طباعة [ " & If(sheetName, "").Trim & " ] رقم: [ " & documentID.ToString(CultureInfo.InvariantCulture) & " ] من سيلا ويب",
@@ -161,11 +161,11 @@ Partial Public NotInheritable Class SilaWebPrints
     Private Shared Sub WriteDeliveryNoteHistory(c As SqlConnection, sheetId As Long, documentId As Long, userNo As Long)
 
         Try
-            Dim t = SilaStoreRepository.Table(c, Nothing, "SELECT SheetName,DocumentType FROM dbo.TblSheet WHERE SheetID=@s", "@s", sheetId)
+            Dim t = VelratoStoreRepository.Table(c, Nothing, "SELECT SheetName,DocumentType FROM dbo.TblSheet WHERE SheetID=@s", "@s", sheetId)
             ' With no sheet row, no history is written.
             If t.Rows.Count = 0 Then Return
             Dim title = DeliveryNoteTitle(Convert.ToInt64(Num(t.Rows(0), "DocumentType")))
-            Dim printedAt = DateTime.Now : SilaStoreRepository.Exec(c, Nothing, "IF OBJECT_ID(N'dbo.TblUserHitory',N'U') IS NOT NULL INSERT dbo.TblUserHitory(DocumentType,DocumentID,HarakaType,EventDate,EventTime,HarakaWasf,UserNo,ComputerName) VALUES(@t,@d,@h,@date,@time,@w,@u,N'SilaWeb')",
+            Dim printedAt = DateTime.Now : VelratoStoreRepository.Exec(c, Nothing, "IF OBJECT_ID(N'dbo.TblUserHitory',N'U') IS NOT NULL INSERT dbo.TblUserHitory(DocumentType,DocumentID,HarakaType,EventDate,EventTime,HarakaWasf,UserNo,ComputerName) VALUES(@t,@d,@h,@date,@time,@w,@u,N'SilaWeb')",
              "@t", sheetId, "@d", documentId, "@h", "طباعة فاتورة", "@date", printedAt.Date, "@time", printedAt.TimeOfDay, "@w", "طباعة " & title & "[ " & Txt(t.Rows(0), "SheetName").Trim & " ] رقم: [ " & documentId.ToString(CultureInfo.InvariantCulture) & " ] من سيلا ويب", "@u", userNo)
         Catch ex As SqlException
         End Try
@@ -180,10 +180,10 @@ Partial Public NotInheritable Class SilaWebPrints
             Dim x = Function(k As String) If(o(k)?.ToString(), "")
             ' A NULL DocumentID is recorded as 0.
             Dim sheetID = Convert.ToInt64(job("SheetID")), documentID = If(IsDBNull(job("DocumentID")), 0L, Convert.ToInt64(job("DocumentID")))
-            Dim sheetName = Convert.ToString(SilaStoreRepository.Scalar(c, Nothing, "SELECT SheetName FROM dbo.TblSheet WHERE SheetID=@s", "@s", sheetID), CultureInfo.InvariantCulture)
+            Dim sheetName = Convert.ToString(VelratoStoreRepository.Scalar(c, Nothing, "SELECT SheetName FROM dbo.TblSheet WHERE SheetID=@s", "@s", sheetID), CultureInfo.InvariantCulture)
             Dim printedAt = DateTime.Now, historyDetails = "طباعة بيانات الجهاز  في [ " & If(sheetName, "").Trim & " ] رقم: [ " & documentID.ToString(CultureInfo.InvariantCulture) & " ]  كالتالي: [ " & x("customer_name") & " | " & x("customer_mobile") & " | " & x("fix_type") & " | " & x("fixer_name") & " | " & x("note") & " ] من سيلا ويب"
             ' Commas and apostrophes are stripped from the free-text details before storing.
-            SilaStoreRepository.Exec(c, Nothing, "IF OBJECT_ID(N'dbo.TblUserHitory',N'U') IS NOT NULL INSERT dbo.TblUserHitory(DocumentType,DocumentID,HarakaType,EventDate,EventTime,HarakaWasf,UserNo,ComputerName) VALUES(@t,@d,@h,@date,@time,@w,@u,N'SilaWeb')", "@t", sheetID, "@d", documentID, "@h", "طباعة بيانات جهاز", "@date", printedAt.Date, "@time", printedAt.TimeOfDay, "@w", historyDetails.Replace(",", "").Replace("'", ""), "@u", Convert.ToInt64(job("UserNo")))
+            VelratoStoreRepository.Exec(c, Nothing, "IF OBJECT_ID(N'dbo.TblUserHitory',N'U') IS NOT NULL INSERT dbo.TblUserHitory(DocumentType,DocumentID,HarakaType,EventDate,EventTime,HarakaWasf,UserNo,ComputerName) VALUES(@t,@d,@h,@date,@time,@w,@u,N'SilaWeb')", "@t", sheetID, "@d", documentID, "@h", "طباعة بيانات جهاز", "@date", printedAt.Date, "@time", printedAt.TimeOfDay, "@w", historyDetails.Replace(",", "").Replace("'", ""), "@u", Convert.ToInt64(job("UserNo")))
         Catch ex As SqlException
         Catch ex As JsonException
         End Try
@@ -195,7 +195,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Using c = New SqlConnection(cs)
             c.Open()
             Dim u As New PrintUser With {.Web = SilaWebRequests.LoadUser(c, Nothing, userNo, cs)}
-            Dim s = SilaStoreRepository.Table(c, Nothing, "SELECT g.*,u.UserName AS PrintUserName,ISNULL(u.UserSingPath,N'') AS PrintUserSingPath FROM dbo.TblUser u LEFT JOIN dbo.TblSecurity g ON g.GroupNo=u.GroupNo WHERE u.UserNo=@u", "@u", userNo)
+            Dim s = VelratoStoreRepository.Table(c, Nothing, "SELECT g.*,u.UserName AS PrintUserName,ISNULL(u.UserSingPath,N'') AS PrintUserSingPath FROM dbo.TblUser u LEFT JOIN dbo.TblSecurity g ON g.GroupNo=u.GroupNo WHERE u.UserNo=@u", "@u", userNo)
             ' Exactly one user row is required. The LEFT JOIN still returns a row for a user whose
             ' group has no security record.
             If s.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_USER_NOT_ENABLED", "")
@@ -203,17 +203,17 @@ Partial Public NotInheritable Class SilaWebPrints
             ' Group settings win over global ones (ProgGroupNo 0), with the lowest IDNumber
             ' breaking ties. For group 3 with rows for 0 and 3, the group-3 row is used. When the
             ' group is 0, the lowest global IDNumber is used.
-            Dim p = SilaStoreRepository.Table(c, Nothing, "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0) IN(@g,0) ORDER BY CASE WHEN ISNULL(ProgGroupNo,0)=@g AND @g<>0 THEN 0 ELSE 1 END,IDNumber", "@g", u.Web.GroupNo)
+            Dim p = VelratoStoreRepository.Table(c, Nothing, "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0) IN(@g,0) ORDER BY CASE WHEN ISNULL(ProgGroupNo,0)=@g AND @g<>0 THEN 0 ELSE 1 END,IDNumber", "@g", u.Web.GroupNo)
             If p.Rows.Count = 0 Then Throw New SilaWebRejection("WEB_PRINT_SETTINGS_MISSING", "")
             u.Prog = p.Rows(0)
             ' The company row is always the lowest-IDNumber global row and must exist.
-            Dim company = SilaStoreRepository.Table(c, Nothing, "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber")
+            Dim company = VelratoStoreRepository.Table(c, Nothing, "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber")
             If company.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_PRINT_SETTINGS_MISSING", "")
             SilaDocumentClassification.ApplyCompanySetting(u.Prog, company.Rows(0))
             SilaWebRequests.ApplyWebRestriction(u.Prog, u.Web)
             ' A NULL CurrID counts as currency 1. Without a global row the system currency fields
             ' keep their defaults.
-            Dim sysCurr = SilaStoreRepository.Table(c, Nothing, "SELECT TOP(1) ISNULL(ps.CurrID,1) CurrID,ISNULL(cu.CurrName,N'') CurrName FROM dbo.TblProgSetting ps LEFT JOIN dbo.TblCurrency cu ON cu.CurrID=ps.CurrID WHERE ISNULL(ps.ProgGroupNo,0)=0 ORDER BY ps.IDNumber")
+            Dim sysCurr = VelratoStoreRepository.Table(c, Nothing, "SELECT TOP(1) ISNULL(ps.CurrID,1) CurrID,ISNULL(cu.CurrName,N'') CurrName FROM dbo.TblProgSetting ps LEFT JOIN dbo.TblCurrency cu ON cu.CurrID=ps.CurrID WHERE ISNULL(ps.ProgGroupNo,0)=0 ORDER BY ps.IDNumber")
             If sysCurr.Rows.Count = 1 Then
                 u.SysCurrID = Convert.ToInt64(Num(sysCurr.Rows(0), "CurrID"))
                 u.SysCurrName = Txt(sysCurr.Rows(0), "CurrName")

@@ -31,7 +31,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim builder As New SqlConnectionStringBuilder(cs) With {.Pooling = False}
         Using cn = New SqlConnection(builder.ConnectionString)
             cn.Open()
-            SilaStoreRepository.Exec(
+            VelratoStoreRepository.Exec(
                 cn,
                 Nothing,
                 "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s,@read_only=1",
@@ -41,11 +41,11 @@ Partial Public NotInheritable Class SilaWebPrints
             ' until the commit below. The currency checks after it run outside that transaction.
             Using tx = cn.BeginTransaction(IsolationLevel.Serializable)
                 ' Zero or duplicate context rows for the user both deny.
-                If Convert.ToInt32(SilaStoreRepository.Scalar(cn, tx, "SELECT COUNT(*) FROM sila_web.v1_ctx() WHERE UserNo=@u",
+                If Convert.ToInt32(VelratoStoreRepository.Scalar(cn, tx, "SELECT COUNT(*) FROM sila_web.v1_ctx() WHERE UserNo=@u",
                     "@u", user.Web.UserNo), CultureInfo.InvariantCulture) <> 1 Then
                     Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
                 End If
-                Dim entry = SilaStoreRepository.Table(cn, tx, "SELECT * FROM sila_web.v1_report_catalog WHERE ReportKey=@k", "@k", key)
+                Dim entry = VelratoStoreRepository.Table(cn, tx, "SELECT * FROM sila_web.v1_report_catalog WHERE ReportKey=@k", "@k", key)
                 ' An unknown report key is reported as permission denied, not as not found.
                 If entry.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
                 result.Entry = entry.Rows(0)
@@ -73,7 +73,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 Dim params = JArray.Parse(Txt(result.Entry, "Params"))
                 If FinancialReportKeys.Contains(key) Then
                     result.FinancialScope = DemandFinancialPrintScope(cn, tx, user, key)
-                    Dim dr = SilaStoreRepository.Table(cn, tx,
+                    Dim dr = VelratoStoreRepository.Table(cn, tx,
                         "SELECT CONVERT(bigint,ScopeBranchID) ScopeBranchID,CONVERT(int,BranchesOn) BranchesOn,CONVERT(int,AvailableBranches) AvailableBranches FROM sila_web.v1_financial_scope").Rows(0)
                     For Each par In params
                         Dim po = TryCast(par, JObject)
@@ -99,7 +99,7 @@ Partial Public NotInheritable Class SilaWebPrints
                             ' A null resolved branch is sent as SQL NULL. Exactly one row with
                             ' EffectiveBranchID >= 0 must come back. A value of 0 leaves the scope
                             ' label empty.
-                            Dim dr = SilaStoreRepository.Table(cn, tx, "SELECT * FROM sila_web.v1_fn_financial_branch_selection(@b) WHERE EffectiveBranchID>=0", "@b", If(shown(i), DBNull.Value)).Rows
+                            Dim dr = VelratoStoreRepository.Table(cn, tx, "SELECT * FROM sila_web.v1_fn_financial_branch_selection(@b) WHERE EffectiveBranchID>=0", "@b", If(shown(i), DBNull.Value)).Rows
                             If dr.Count <> 1 Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
                             result.FinancialScope = If(Convert.ToInt64(Num(dr(0), "EffectiveBranchID")) > 0,
                                                    "فرع " & Txt(dr(0), "ScopeLabel"), "")
@@ -136,7 +136,7 @@ Partial Public NotInheritable Class SilaWebPrints
                     Next
                     stmtParams.Add("@max")
                     stmtParams.Add(ReportPrintMaxRows + 1) ' زيادة واحدة لكشف التقطيع
-                    raw = SilaStoreRepository.Table(cn, tx,
+                    raw = VelratoStoreRepository.Table(cn, tx,
                         "SELECT TOP(@max) " & String.Join(",", colKeys.Select(Function(k) "[" & k & "]")) &
                         " FROM sila_web.[" & fn & "](" & String.Join(",", paramNames) & ") ORDER BY " & order,
                         stmtParams.ToArray())

@@ -125,7 +125,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 ' No usable logo file -> clear the stored one so the site falls back to the default mark.
                 If logoFile = "" OrElse Not IO.File.Exists(logoFile) OrElse New IO.FileInfo(logoFile).Length > 2 * 1024 * 1024 Then
                     ' The Logo IS NOT NULL filter keeps repeated clears from rewriting UpdatedUtc.
-                    SilaStoreRepository.Exec(sw, Nothing, "UPDATE sila_web.Branding SET Logo=NULL,LogoType=NULL,LogoHash=NULL,UpdatedUtc=SYSUTCDATETIME() WHERE Id=1 AND Logo IS NOT NULL")
+                    VelratoStoreRepository.Exec(sw, Nothing, "UPDATE sila_web.Branding SET Logo=NULL,LogoType=NULL,LogoHash=NULL,UpdatedUtc=SYSUTCDATETIME() WHERE Id=1 AND Logo IS NOT NULL")
                     Return
                 End If
                 Dim lbytes = IO.File.ReadAllBytes(logoFile)
@@ -139,7 +139,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 If ltype = "" Then Return
                 ' This creates row 1 if it is absent. The update then writes only when the hash
                 ' differs, so an unchanged file costs no write.
-                SilaStoreRepository.Exec(sw, Nothing, "IF NOT EXISTS(SELECT 1 FROM sila_web.Branding WHERE Id=1) INSERT sila_web.Branding(Id) VALUES(1); UPDATE sila_web.Branding SET Logo=@l,LogoType=@t,LogoHash=@h,UpdatedUtc=SYSUTCDATETIME() WHERE Id=1 AND (LogoHash IS NULL OR LogoHash<>@h)",
+                VelratoStoreRepository.Exec(sw, Nothing, "IF NOT EXISTS(SELECT 1 FROM sila_web.Branding WHERE Id=1) INSERT sila_web.Branding(Id) VALUES(1); UPDATE sila_web.Branding SET Logo=@l,LogoType=@t,LogoHash=@h,UpdatedUtc=SYSUTCDATETIME() WHERE Id=1 AND (LogoHash IS NULL OR LogoHash<>@h)",
                     "@l", lbytes, "@t", ltype, "@h", lhash)
             End Using
         Catch

@@ -17,7 +17,7 @@ Partial Public NotInheritable Class SilaWebPrints
         End If
         ' A specific currency id is looked up even if it is marked deleted. Id 0 lists every
         ' non-deleted currency with the system currency first.
-        Dim currencies = SilaStoreRepository.Table(c, tx, "SELECT CurrID,CurrName FROM dbo.TblCurrency WHERE CurrID=@c OR (@c=0 AND ISNULL(Del,0)=0) ORDER BY CASE WHEN CurrID=@base THEN 0 ELSE 1 END,CurrID", "@c", requestedCurrency, "@base", user.SysCurrID)
+        Dim currencies = VelratoStoreRepository.Table(c, tx, "SELECT CurrID,CurrName FROM dbo.TblCurrency WHERE CurrID=@c OR (@c=0 AND ISNULL(Del,0)=0) ORDER BY CASE WHEN CurrID=@base THEN 0 ELSE 1 END,CurrID", "@c", requestedCurrency, "@base", user.SysCurrID)
         Dim targets As New List(Of KeyValuePair(Of Long, String))()
         If requestedCurrency = 0 Then targets.Add(New KeyValuePair(Of Long, String)(0, user.SysCurrName))
         For Each row As DataRow In currencies.Rows
@@ -44,7 +44,7 @@ Partial Public NotInheritable Class SilaWebPrints
                 ' current target key, and a missing value is sent as DBNull.
                 values2.Add(If(i = currencyOrdinal, CType(target.Key, Object), If(values(i), DBNull.Value)))
             Next
-            Dim totals = SilaStoreRepository.Table(c, tx, "SELECT COUNT_BIG(*) AS RowsCount,SUM(CASE WHEN RowNo=0 THEN Debit-Credit ELSE 0 END) AS Opening,SUM(CASE WHEN RowNo<>0 THEN Debit-Credit ELSE 0 END) AS Period,SUM(Debit-Credit) AS Closing FROM sila_web.[" & fn & "](" & String.Join(",", args) & ")", values2.ToArray())
+            Dim totals = VelratoStoreRepository.Table(c, tx, "SELECT COUNT_BIG(*) AS RowsCount,SUM(CASE WHEN RowNo=0 THEN Debit-Credit ELSE 0 END) AS Opening,SUM(CASE WHEN RowNo<>0 THEN Debit-Credit ELSE 0 END) AS Period,SUM(Debit-Credit) AS Closing FROM sila_web.[" & fn & "](" & String.Join(",", args) & ")", values2.ToArray())
             ' An aggregate without GROUP BY yields exactly one row, so any other count is
             ' rejected.
             If totals.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
@@ -72,7 +72,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Try
             Using c As SqlClient.SqlConnection = OpenFinancialPrintConnection(cs, user)
                 Using tx = c.BeginTransaction(IsolationLevel.Serializable)
-                    Dim rows = SilaStoreRepository.Table(c, tx, "SELECT * FROM sila_web.v1_fn_account_currency_scope_balance(@t,@c)", "@t", treeId, "@c", If(currId > 0, currId, user.SysCurrID))
+                    Dim rows = VelratoStoreRepository.Table(c, tx, "SELECT * FROM sila_web.v1_fn_account_currency_scope_balance(@t,@c)", "@t", treeId, "@c", If(currId > 0, currId, user.SysCurrID))
                     ' Only a single row in state "complete" that has an Amount counts. Anything
                     ' else returns Nothing and the transaction is not committed.
                     If rows.Rows.Count <> 1 OrElse Txt(rows.Rows(0), "BalanceState") <> "complete" OrElse Not HasValue(rows.Rows(0), "Amount") Then Return Nothing
@@ -117,19 +117,19 @@ Partial Public NotInheritable Class SilaWebPrints
 
     Private Shared Sub BindPrintSession(c As SqlClient.SqlConnection, session As Guid)
         If session = Guid.Empty Then Return
-        SilaStoreRepository.Exec(c, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s,@read_only=1", "@s", session.ToString())
+        VelratoStoreRepository.Exec(c, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s,@read_only=1", "@s", session.ToString())
     End Sub
 
     Private Shared Function ReadPrintPrivacyStamp(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, user As PrintUser) As String
         ' With no user, the program check is skipped and the database settings decide.
         If user IsNot Nothing AndAlso Not SilaDocumentClassification.IsEnabled(user.Prog) Then Return ""
-        If IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT COL_LENGTH(N'dbo.TblProgSetting',N'DocumentClassificationEnabled')")) Then Return ""
-        Dim mode = Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL((SELECT TOP(1) CONVERT(int,ISNULL(DocumentClassificationEnabled,0)) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber),0)"), Globalization.CultureInfo.InvariantCulture)
+        If IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT COL_LENGTH(N'dbo.TblProgSetting',N'DocumentClassificationEnabled')")) Then Return ""
+        Dim mode = Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL((SELECT TOP(1) CONVERT(int,ISNULL(DocumentClassificationEnabled,0)) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber),0)"), Globalization.CultureInfo.InvariantCulture)
         If mode = 0 Then Return ""
         ' Any mode other than 0 or 1, or a missing snapshot table, is rejected instead of printing
         ' without a stamp.
-        If mode <> 1 OrElse IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID(N'dbo.TblDocumentClassificationSnapshotState',N'U')")) Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
-        Dim generation = SilaStoreRepository.Table(c, tx, "SELECT Generation FROM dbo.TblDocumentClassificationSnapshotState WHERE Id=1")
+        If mode <> 1 OrElse IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID(N'dbo.TblDocumentClassificationSnapshotState',N'U')")) Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
+        Dim generation = VelratoStoreRepository.Table(c, tx, "SELECT Generation FROM dbo.TblDocumentClassificationSnapshotState WHERE Id=1")
         If generation.Rows.Count <> 1 OrElse Not HasValue(generation.Rows(0), "Generation") Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
         Return "privacy:" & Txt(generation.Rows(0), "Generation")
     End Function
@@ -142,9 +142,9 @@ Partial Public NotInheritable Class SilaWebPrints
     Private Shared Function ReadFinancialAuthority(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, user As PrintUser) As String
         Dim privacy As String = ReadPrintPrivacyStamp(c, tx, user)
         If user.SessionID = Guid.Empty Then Return privacy
-        If IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID(N'sila_web.v1_financial_scope')")) OrElse
-           IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID(N'sila_web.v1_native_scope_identity')")) Then Return privacy
-        Dim rows = SilaStoreRepository.Table(c, tx, "SELECT CONVERT(nvarchar(36),n.Epoch) Epoch,n.NativeGeneration,s.ScopeBranchID,s.ScopeLabel FROM sila_web.v1_native_scope_identity i JOIN sila_web.NativeReadSync n ON n.UserNo=i.UserNo CROSS JOIN sila_web.v1_financial_scope s WHERE i.UserNo=@u AND i.SessionID=@session", "@u", user.Web.UserNo, "@session", user.SessionID)
+        If IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID(N'sila_web.v1_financial_scope')")) OrElse
+           IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID(N'sila_web.v1_native_scope_identity')")) Then Return privacy
+        Dim rows = VelratoStoreRepository.Table(c, tx, "SELECT CONVERT(nvarchar(36),n.Epoch) Epoch,n.NativeGeneration,s.ScopeBranchID,s.ScopeLabel FROM sila_web.v1_native_scope_identity i JOIN sila_web.NativeReadSync n ON n.UserNo=i.UserNo CROSS JOIN sila_web.v1_financial_scope s WHERE i.UserNo=@u AND i.SessionID=@session", "@u", user.Web.UserNo, "@session", user.SessionID)
         If rows.Rows.Count <> 1 Then Return privacy
         Dim r = rows.Rows(0)
         Return privacy & "|" & Txt(r, "Epoch") & "|" & Txt(r, "NativeGeneration") & "|" & Txt(r, "ScopeBranchID") & "|" & Txt(r, "ScopeLabel")
@@ -176,9 +176,9 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim c As New SqlClient.SqlConnection(builder.ConnectionString)
         Try
             c.Open()
-            SilaStoreRepository.Exec(c, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s,@read_only=1", "@s", user.SessionID.ToString())
-            If Convert.ToInt32(SilaStoreRepository.Scalar(c, Nothing, "SELECT COUNT(*) FROM sila_web.v1_ctx() WHERE UserNo=@u", "@u", user.Web.UserNo), Globalization.CultureInfo.InvariantCulture) <> 1 OrElse
-               IsDBNull(SilaStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.v1_financial_scope')")) Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
+            VelratoStoreRepository.Exec(c, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s,@read_only=1", "@s", user.SessionID.ToString())
+            If Convert.ToInt32(VelratoStoreRepository.Scalar(c, Nothing, "SELECT COUNT(*) FROM sila_web.v1_ctx() WHERE UserNo=@u", "@u", user.Web.UserNo), Globalization.CultureInfo.InvariantCulture) <> 1 OrElse
+               IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.v1_financial_scope')")) Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
             Return c
         Catch
             c.Dispose()
@@ -189,7 +189,7 @@ Partial Public NotInheritable Class SilaWebPrints
     Private Shared Sub DemandCompanyStatementScope(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction)
         ' If the selection function does not exist, branches are treated as off and all branches
         ' as visible.
-        Dim selected = SilaStoreRepository.Table(c, tx, "IF OBJECT_ID(N'sila_web.v1_fn_financial_branch_selection',N'IF') IS NULL SELECT CONVERT(int,0) BranchesOn,CONVERT(int,1) SeeAllBranches ELSE SELECT CONVERT(int,ISNULL(BranchesOn,0)) BranchesOn,CONVERT(int,ISNULL(SeeAllBranches,0)) SeeAllBranches FROM sila_web.v1_fn_financial_branch_selection(NULL)")
+        Dim selected = VelratoStoreRepository.Table(c, tx, "IF OBJECT_ID(N'sila_web.v1_fn_financial_branch_selection',N'IF') IS NULL SELECT CONVERT(int,0) BranchesOn,CONVERT(int,1) SeeAllBranches ELSE SELECT CONVERT(int,ISNULL(BranchesOn,0)) BranchesOn,CONVERT(int,ISNULL(SeeAllBranches,0)) SeeAllBranches FROM sila_web.v1_fn_financial_branch_selection(NULL)")
         If selected.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
         If Num(selected.Rows(0), "BranchesOn") <> 0 AndAlso Num(selected.Rows(0), "SeeAllBranches") = 0 Then
             Throw New SilaWebRejection("WEB_REPORT_NOT_AVAILABLE", "القوائم المالية الكبرى تُعرض للشركة كلها، وصلاحيتك على فروع محددة. يطلبها من يملك صلاحية كل الفروع.")
@@ -197,11 +197,11 @@ Partial Public NotInheritable Class SilaWebPrints
     End Sub
 
     Private Shared Function DemandFinancialPrintScope(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, user As PrintUser, key As String) As String
-        If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM sila_web.v1_ctx() WHERE UserNo=@u", "@u", user.Web.UserNo), Globalization.CultureInfo.InvariantCulture) <> 1 OrElse
-           Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM sila_web.v1_financial_report_scope WHERE ReportKey=@k AND Ready=1", "@k", key), Globalization.CultureInfo.InvariantCulture) <> 1 Then
+        If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM sila_web.v1_ctx() WHERE UserNo=@u", "@u", user.Web.UserNo), Globalization.CultureInfo.InvariantCulture) <> 1 OrElse
+           Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM sila_web.v1_financial_report_scope WHERE ReportKey=@k AND Ready=1", "@k", key), Globalization.CultureInfo.InvariantCulture) <> 1 Then
             Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
         End If
-        Dim scope = SilaStoreRepository.Table(c, tx, "SELECT * FROM sila_web.v1_financial_scope")
+        Dim scope = VelratoStoreRepository.Table(c, tx, "SELECT * FROM sila_web.v1_financial_scope")
         If scope.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "")
         user.StatementBranchID = Convert.ToInt64(Num(scope.Rows(0), "ScopeBranchID"))
         ' A ScopeBranchID of 0 or less means company-wide scope and gives an empty label.
@@ -229,7 +229,7 @@ Partial Public NotInheritable Class SilaWebPrints
     Private Shared Function Table(cs As String, sql As String, ParamArray pairs() As Object) As DataTable
         Using c As New SqlClient.SqlConnection(cs)
             c.Open()
-            Return SilaStoreRepository.Table(c, Nothing, sql, pairs)
+            Return VelratoStoreRepository.Table(c, Nothing, sql, pairs)
         End Using
     End Function
 
@@ -241,7 +241,7 @@ Partial Public NotInheritable Class SilaWebPrints
     Private Shared Function Scalar(cs As String, sql As String, ParamArray pairs() As Object) As Object
         Using c As New SqlClient.SqlConnection(cs)
             c.Open()
-            Return SilaStoreRepository.Scalar(c, Nothing, sql, pairs)
+            Return VelratoStoreRepository.Scalar(c, Nothing, sql, pairs)
         End Using
     End Function
 

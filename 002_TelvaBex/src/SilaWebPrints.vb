@@ -46,7 +46,7 @@ Partial Public NotInheritable Class SilaWebPrints
                                                       pdf As Byte(), fileName As String,
                                                       stamp As SilaAiArtifactAuthority.Snapshot) As Boolean
         Dim shareId = Convert.ToInt64(job("ShareLinkID"))
-        If Convert.ToString(SilaStoreRepository.Scalar(c, tx,
+        If Convert.ToString(VelratoStoreRepository.Scalar(c, tx,
                 "SELECT Kind FROM sila_web.ShareLink WHERE ShareLinkID=@l", "@l", shareId)) <> "report" Then
             Return False
         End If
@@ -65,7 +65,7 @@ Partial Public NotInheritable Class SilaWebPrints
         ' thrown instead of a silent no-op. Params compare with ISNULL, so NULL and an empty
         ' string count as equal. RelayState stays NULL when it was NULL; any other value is reset
         ' to 'pending' with zero attempts.
-        SilaStoreRepository.Exec(c, tx,
+        VelratoStoreRepository.Exec(c, tx,
             "UPDATE sila_web.ShareLink SET Pdf=@pdf,FileName=@file,FinancialSnapshotReady=1," &
             "FinancialSessionID=@session,FinancialAuthorityGeneration=@generation," &
             "FinancialPrivacyGeneration=@privacy," &

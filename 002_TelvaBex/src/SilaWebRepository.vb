@@ -33,7 +33,7 @@ Public NotInheritable Class SilaWebRepository
     End Function
 
     Public Shared Function Ready(c As SqlConnection, Optional tx As SqlTransaction = Nothing) As Boolean
-        Return Not IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID('sila_web.Request')"))
+        Return Not IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID('sila_web.Request')"))
     End Function
 
     Public Sub DemandAdmin(c As SqlConnection, tx As SqlTransaction)
@@ -41,7 +41,7 @@ Public NotInheritable Class SilaWebRepository
         If Actor < 0 Then Throw New UnauthorizedAccessException("يلزم تسجيل الدخول")
         ' A non-zero Actor must match exactly one user whose group has a non-zero BarSecurity.
         ' Actor 0 passes without a lookup.
-        If Actor <> 0 AndAlso Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblUser u JOIN dbo.TblSecurity s ON s.GroupNo=u.GroupNo WHERE u.UserNo=@u AND ISNULL(s.BarSecurity,0)<>0", "@u", Actor)) <> 1 Then
+        If Actor <> 0 AndAlso Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblUser u JOIN dbo.TblSecurity s ON s.GroupNo=u.GroupNo WHERE u.UserNo=@u AND ISNULL(s.BarSecurity,0)<>0", "@u", Actor)) <> 1 Then
             Throw New UnauthorizedAccessException("لا تملك صلاحية إدارة سيلا ويب")
         End If
     End Sub
@@ -95,7 +95,7 @@ Public NotInheritable Class SilaWebRepository
             If Not Ready(c) Then Return ""
             ' Class 3 is a schema-level extended property. The value read is the hash that
             ' InstallCore stored on the sila_web schema.
-            Return Convert.ToString(SilaStoreRepository.Scalar(c, Nothing, "SELECT CONVERT(nvarchar(128),value) FROM sys.extended_properties WHERE class=3 AND major_id=SCHEMA_ID(N'sila_web') AND name=@n", "@n", ContractMarkerName))
+            Return Convert.ToString(VelratoStoreRepository.Scalar(c, Nothing, "SELECT CONVERT(nvarchar(128),value) FROM sys.extended_properties WHERE class=3 AND major_id=SCHEMA_ID(N'sila_web') AND name=@n", "@n", ContractMarkerName))
         End Using
     End Function
 
@@ -123,18 +123,18 @@ Public NotInheritable Class SilaWebRepository
     Private Sub InstallCore(c As SqlConnection, script As String, action As String)
         ' COL_LENGTH returns NULL when the table or column is absent. All prerequisite checks run
         ' before the transaction, so nothing is locked or written if one fails.
-        If IsDBNull(SilaStoreRepository.Scalar(c, Nothing, "SELECT COL_LENGTH(N'dbo.TblSecurity',N'BarSilaAi')")) Then
+        If IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT COL_LENGTH(N'dbo.TblSecurity',N'BarSilaAi')")) Then
             Throw New InvalidOperationException("حدّث قاعدة البيانات من برنامج سيلا أولًا (عمود صلاحية سيلا AI غير موجود)، ثم اضغط «تشغيل سيلا ويب» مرة أخرى.")
         End If
         For Each col As String In New String() {"TblSecurity|ShowMarbleTechnicianWages", "TblProgSetting|SystemEdit_Marble"}
             Dim parts = col.Split("|"c)
-            If IsDBNull(SilaStoreRepository.Scalar(c, Nothing, "SELECT COL_LENGTH(@t,@c)", "@t", "dbo." & parts(0), "@c", parts(1))) Then
+            If IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT COL_LENGTH(@t,@c)", "@t", "dbo." & parts(0), "@c", parts(1))) Then
                 Throw New InvalidOperationException("حدّث قاعدة البيانات من برنامج سيلا أولًا (أعمدة تحديث الرخام غير موجودة)، ثم اضغط «تشغيل سيلا ويب» مرة أخرى.")
             End If
         Next
         For Each col As String In New String() {"TblFinancialTxn|FinancialTxnID", "TblSecurity|BarFinancialTxn", "TblSecurity|AllowFinancialTxnApprove"}
             Dim parts = col.Split("|"c)
-            If IsDBNull(SilaStoreRepository.Scalar(c, Nothing, "SELECT COL_LENGTH(@t,@c)", "@t", "dbo." & parts(0), "@c", parts(1))) Then
+            If IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT COL_LENGTH(@t,@c)", "@t", "dbo." & parts(0), "@c", parts(1))) Then
                 Throw New InvalidOperationException("حدّث قاعدة البيانات من برنامج سيلا أولًا (جدول «سند مالي» وصلاحيته غير موجودة)، ثم اضغط «تشغيل سيلا ويب» مرة أخرى.")
             End If
         Next
@@ -143,9 +143,9 @@ Public NotInheritable Class SilaWebRepository
             ' sp_getapplock returns a negative code when the lock is not granted within 15000 ms.
             ' That surfaces as error 51419. The lock belongs to the transaction and is released at
             ' commit or rollback.
-            SilaStoreRepository.Exec(c, tx, "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource='SilaWeb:Schema',@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=15000; IF @r<0 THROW 51419,'WEB_SCHEMA_BUSY',1;")
+            VelratoStoreRepository.Exec(c, tx, "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource='SilaWeb:Schema',@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=15000; IF @r<0 THROW 51419,'WEB_SCHEMA_BUSY',1;")
             For Each batch In SplitBatches(script)
-                SilaStoreRepository.Exec(c, tx, batch)
+                VelratoStoreRepository.Exec(c, tx, batch)
             Next
             ' These run after the script batches and inside the same transaction, so a failure in
             ' them rolls back the whole upgrade.
@@ -154,7 +154,7 @@ Public NotInheritable Class SilaWebRepository
             Dim hash = ScriptHash(script)
             ' sp_addextendedproperty fails if the property already exists, so the first install
             ' adds it and later upgrades update it.
-            SilaStoreRepository.Exec(c, tx, "IF EXISTS(SELECT 1 FROM sys.extended_properties WHERE class=3 AND major_id=SCHEMA_ID(N'sila_web') AND name=@n) EXEC sys.sp_updateextendedproperty @name=@n,@value=@v,@level0type=N'SCHEMA',@level0name=N'sila_web' ELSE EXEC sys.sp_addextendedproperty @name=@n,@value=@v,@level0type=N'SCHEMA',@level0name=N'sila_web';",
+            VelratoStoreRepository.Exec(c, tx, "IF EXISTS(SELECT 1 FROM sys.extended_properties WHERE class=3 AND major_id=SCHEMA_ID(N'sila_web') AND name=@n) EXEC sys.sp_updateextendedproperty @name=@n,@value=@v,@level0type=N'SCHEMA',@level0name=N'sila_web' ELSE EXEC sys.sp_addextendedproperty @name=@n,@value=@v,@level0type=N'SCHEMA',@level0name=N'sila_web';",
                 "@n", ContractMarkerName, "@v", hash)
             ' The audit keeps only the first 12 hex characters of the hash.
             Audit(c, tx, action, hash.Substring(0, 12))
@@ -168,20 +168,20 @@ Public NotInheritable Class SilaWebRepository
             If Not Ready(c, tx) Then Throw New InvalidOperationException("اضغط «تشغيل سيلا ويب» أولًا ليجهّز سيلا قاعدة البيانات.")
             ' Leaving without Commit lets the transaction roll back on dispose. An already enabled
             ' portal writes nothing and gets no audit row.
-            If Convert.ToBoolean(SilaStoreRepository.Scalar(c, tx, "SELECT Enabled FROM sila_web.Settings WHERE Id=1")) Then Return
-            SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.Settings SET Enabled=1,UpdatedBy=@u,UpdatedAt=SYSUTCDATETIME() WHERE Id=1", "@u", Actor)
+            If Convert.ToBoolean(VelratoStoreRepository.Scalar(c, tx, "SELECT Enabled FROM sila_web.Settings WHERE Id=1")) Then Return
+            VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.Settings SET Enabled=1,UpdatedBy=@u,UpdatedAt=SYSUTCDATETIME() WHERE Id=1", "@u", Actor)
             Audit(c, tx, "enable", "1")
             tx.Commit()
         End Using
     End Sub
 
     Public Sub Audit(c As SqlConnection, tx As SqlTransaction, action As String, id As String)
-        SilaStoreRepository.Exec(c, tx, "INSERT sila_web.Audit(Actor,Action,EntityID) VALUES(@u,@a,@id)", "@u", Actor, "@a", action, "@id", If(id, ""))
+        VelratoStoreRepository.Exec(c, tx, "INSERT sila_web.Audit(Actor,Action,EntityID) VALUES(@u,@a,@id)", "@u", Actor, "@a", action, "@id", If(id, ""))
     End Sub
 
     Public Function Read(sql As String, ParamArray pairs() As Object) As DataTable
         Using c = Open()
-            Return SilaStoreRepository.Table(c, Nothing, sql, pairs)
+            Return VelratoStoreRepository.Table(c, Nothing, sql, pairs)
         End Using
     End Function
 
@@ -204,7 +204,7 @@ Public NotInheritable Class SilaWebRepository
             DemandAdmin(c, tx)
             If Not Ready(c, tx) Then Throw New InvalidOperationException("اضغط «تشغيل سيلا ويب» أولًا ليجهّز سيلا قاعدة البيانات.")
             ' Every save clears PausedCode, whatever value was passed for enabled.
-            SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.Settings SET Enabled=@e,WorkerPollSeconds=@p,PausedCode=NULL,UpdatedBy=@u,UpdatedAt=SYSUTCDATETIME() WHERE Id=1", "@e", enabled, "@p", pollSeconds, "@u", Actor)
+            VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.Settings SET Enabled=@e,WorkerPollSeconds=@p,PausedCode=NULL,UpdatedBy=@u,UpdatedAt=SYSUTCDATETIME() WHERE Id=1", "@e", enabled, "@p", pollSeconds, "@u", Actor)
             Audit(c, tx, If(enabled, "enable", "disable"), "1")
             tx.Commit()
         End Using
@@ -212,7 +212,7 @@ Public NotInheritable Class SilaWebRepository
 
     Public Function HasPublicPrice() As Boolean
         Using c = Open()
-            Return Ready(c) AndAlso Not IsDBNull(SilaStoreRepository.Scalar(c, Nothing, "SELECT COL_LENGTH('sila_web.Settings','PublicPriceEnabled')"))
+            Return Ready(c) AndAlso Not IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT COL_LENGTH('sila_web.Settings','PublicPriceEnabled')"))
         End Using
     End Function
 
@@ -223,11 +223,11 @@ Public NotInheritable Class SilaWebRepository
             If Not Ready(c, tx) Then Throw New InvalidOperationException("اضغط «تشغيل سيلا ويب» أولًا ليجهّز سيلا قاعدة البيانات.")
             ' A schema that is installed but not upgraded lacks this column, so the caller must
             ' install again first.
-            If IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT COL_LENGTH('sila_web.Settings','PublicPriceEnabled')")) Then
+            If IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT COL_LENGTH('sila_web.Settings','PublicPriceEnabled')")) Then
                 Throw New InvalidOperationException("اضغط «تشغيل سيلا ويب» ليحدّث سيلا قاعدة البيانات ويظهر كاشف الأسعار.")
             End If
-            Dim wasPrice = Convert.ToBoolean(SilaStoreRepository.Scalar(c, tx, "SELECT PublicPriceEnabled FROM sila_web.Settings WHERE Id=1"))
-            SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.Settings SET Enabled=@e,WorkerPollSeconds=@p,PublicPriceEnabled=@pp,PausedCode=NULL,UpdatedBy=@u,UpdatedAt=SYSUTCDATETIME() WHERE Id=1", "@e", enabled, "@p", pollSeconds, "@pp", publicPrice, "@u", Actor)
+            Dim wasPrice = Convert.ToBoolean(VelratoStoreRepository.Scalar(c, tx, "SELECT PublicPriceEnabled FROM sila_web.Settings WHERE Id=1"))
+            VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.Settings SET Enabled=@e,WorkerPollSeconds=@p,PublicPriceEnabled=@pp,PausedCode=NULL,UpdatedBy=@u,UpdatedAt=SYSUTCDATETIME() WHERE Id=1", "@e", enabled, "@p", pollSeconds, "@pp", publicPrice, "@u", Actor)
             ' An enable or disable row is written on every save, even when the value is unchanged.
             ' The price audit is written only on an actual change.
             Audit(c, tx, If(enabled, "enable", "disable"), "1")
@@ -241,12 +241,12 @@ Public NotInheritable Class SilaWebRepository
         Using c = Open(), tx = c.BeginTransaction(IsolationLevel.Serializable)
             DemandAdmin(c, tx)
             If Not Ready(c, tx) Then Throw New InvalidOperationException("اضغط «تشغيل سيلا ويب» أولًا ليجهّز سيلا قاعدة البيانات.")
-            If IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT COL_LENGTH('sila_web.Settings','ShareLinksEnabled')")) Then
+            If IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT COL_LENGTH('sila_web.Settings','ShareLinksEnabled')")) Then
                 Throw New InvalidOperationException("اضغط «تشغيل سيلا ويب» ليحدّث سيلا قاعدة البيانات وتظهر الروابط العامة.")
             End If
-            Dim wasShare = Convert.ToBoolean(SilaStoreRepository.Scalar(c, tx, "SELECT ShareLinksEnabled FROM sila_web.Settings WHERE Id=1"))
-            Dim oldDays = Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT ShareLinkDays FROM sila_web.Settings WHERE Id=1"))
-            SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.Settings SET ShareLinksEnabled=@s,ShareLinkDays=@d,UpdatedBy=@u,UpdatedAt=SYSUTCDATETIME() WHERE Id=1", "@s", enabled, "@d", days, "@u", Actor)
+            Dim wasShare = Convert.ToBoolean(VelratoStoreRepository.Scalar(c, tx, "SELECT ShareLinksEnabled FROM sila_web.Settings WHERE Id=1"))
+            Dim oldDays = Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT ShareLinkDays FROM sila_web.Settings WHERE Id=1"))
+            VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.Settings SET ShareLinksEnabled=@s,ShareLinkDays=@d,UpdatedBy=@u,UpdatedAt=SYSUTCDATETIME() WHERE Id=1", "@s", enabled, "@d", days, "@u", Actor)
             If wasShare <> enabled Then Audit(c, tx, If(enabled, "share_links_on", "share_links_off"), "1")
             ' The audit stores the new day count in invariant form, for example "14".
             If oldDays <> days Then Audit(c, tx, "share_links_days", days.ToString(Globalization.CultureInfo.InvariantCulture))
@@ -256,7 +256,7 @@ Public NotInheritable Class SilaWebRepository
 
     Public Function HasDictation() As Boolean
         Using c = Open()
-            Return Ready(c) AndAlso Not IsDBNull(SilaStoreRepository.Scalar(c, Nothing, "SELECT COL_LENGTH('sila_web.Settings','DictationEngine')"))
+            Return Ready(c) AndAlso Not IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT COL_LENGTH('sila_web.Settings','DictationEngine')"))
         End Using
     End Function
 
@@ -269,17 +269,17 @@ Public NotInheritable Class SilaWebRepository
         Using c = Open(), tx = c.BeginTransaction(IsolationLevel.Serializable)
             DemandAdmin(c, tx)
             If Not Ready(c, tx) Then Throw New InvalidOperationException("اضغط «تشغيل سيلا ويب» أولًا ليجهّز سيلا قاعدة البيانات.")
-            If IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT COL_LENGTH('sila_web.Settings','DictationEngine')")) Then
+            If IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT COL_LENGTH('sila_web.Settings','DictationEngine')")) Then
                 Throw New InvalidOperationException("اضغط «تشغيل سيلا ويب» ليحدّث سيلا قاعدة البيانات ويظهر محرك الإملاء.")
             End If
             ' ISNULL maps a stored NULL back to "", so it compares equal to the "" that means
             ' automatic.
-            Dim old = Convert.ToString(SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(DictationEngine,'') FROM sila_web.Settings WHERE Id=1"), Globalization.CultureInfo.InvariantCulture)
+            Dim old = Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(DictationEngine,'') FROM sila_web.Settings WHERE Id=1"), Globalization.CultureInfo.InvariantCulture)
             ' An unchanged engine returns without commit, so no update and no audit row are
             ' written.
             If String.Equals(old, engine, StringComparison.Ordinal) Then Return
             ' Automatic ("") is stored as NULL, not as an empty string.
-            SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.Settings SET DictationEngine=NULLIF(@e,''),UpdatedBy=@u,UpdatedAt=SYSUTCDATETIME() WHERE Id=1", "@e", engine, "@u", Actor)
+            VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.Settings SET DictationEngine=NULLIF(@e,''),UpdatedBy=@u,UpdatedAt=SYSUTCDATETIME() WHERE Id=1", "@e", engine, "@u", Actor)
             Audit(c, tx, "dictation_engine", If(engine = "", "auto", engine))
             tx.Commit()
         End Using
@@ -306,15 +306,15 @@ Public NotInheritable Class SilaWebRepository
         If userNo <= 0 Then Throw New ArgumentException("اختر مستخدمًا حقيقيًا؛ المسؤول الافتراضي لا يدخل من الويب")
         Using c = Open(), tx = c.BeginTransaction()
             DemandAdmin(c, tx)
-            If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblUser WHERE UserNo=@u", "@u", userNo)) <> 1 Then Throw New InvalidOperationException("المستخدم غير موجود")
+            If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblUser WHERE UserNo=@u", "@u", userNo)) <> 1 Then Throw New InvalidOperationException("المستخدم غير موجود")
             ' UPDLOCK and SERIALIZABLE hold the key range between the update and the insert, so
             ' two concurrent calls cannot both insert a row for the same user.
-            SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.UserAccess WITH(UPDLOCK,SERIALIZABLE) SET WebEnabled=@e,UpdatedBy=@a,UpdatedAt=SYSUTCDATETIME() WHERE UserNo=@u; IF @@ROWCOUNT=0 INSERT sila_web.UserAccess(UserNo,WebEnabled,UpdatedBy) VALUES(@u,@e,@a);", "@u", userNo, "@e", enabled, "@a", Actor)
+            VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.UserAccess WITH(UPDLOCK,SERIALIZABLE) SET WebEnabled=@e,UpdatedBy=@a,UpdatedAt=SYSUTCDATETIME() WHERE UserNo=@u; IF @@ROWCOUNT=0 INSERT sila_web.UserAccess(UserNo,WebEnabled,UpdatedBy) VALUES(@u,@e,@a);", "@u", userNo, "@e", enabled, "@a", Actor)
             ' Only open sessions are stamped, so earlier revocation times and revokers are kept.
-            If Not enabled Then SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.Session SET RevokedUtc=SYSUTCDATETIME(),RevokedBy=@a WHERE UserNo=@u AND RevokedUtc IS NULL", "@u", userNo, "@a", Actor)
+            If Not enabled Then VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.Session SET RevokedUtc=SYSUTCDATETIME(),RevokedBy=@a WHERE UserNo=@u AND RevokedUtc IS NULL", "@u", userNo, "@a", Actor)
             ' إقفال الويب يُقفل سيلا AI معه ويُفرغ حجز مقاعده
             If Not enabled AndAlso SilaWebSeats.HasSeatColumns(c, tx) Then
-                SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.UserAccess SET AiEnabled=0,WebSeatUtc=NULL,AiSeatUtc=NULL,WebSeatOverflow=0,AiSeatOverflow=0 WHERE UserNo=@u", "@u", userNo)
+                VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.UserAccess SET AiEnabled=0,WebSeatUtc=NULL,AiSeatUtc=NULL,WebSeatOverflow=0,AiSeatOverflow=0 WHERE UserNo=@u", "@u", userNo)
             End If
             Audit(c, tx, If(enabled, "user_enable", "user_disable"), userNo.ToString(Globalization.CultureInfo.InvariantCulture))
             tx.Commit()
@@ -329,10 +329,10 @@ Public NotInheritable Class SilaWebRepository
             If Not SilaWebSeats.HasSeatColumns(c, tx) Then Throw New InvalidOperationException("اضغط «تشغيل سيلا ويب» أولًا ليظهر خيار سيلا AI للمستخدمين.")
             ' The enable path takes HOLDLOCK on the web row, so web access cannot be turned off by
             ' another transaction before this one commits. Disabling AI has no such requirement.
-            If enabled AndAlso Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM sila_web.UserAccess WITH(UPDLOCK,HOLDLOCK) WHERE UserNo=@u AND WebEnabled=1", "@u", userNo)) <> 1 Then Throw New InvalidOperationException("فعّل «سيلا ويب» للمستخدم أولًا؛ سيلا AI يعمل من داخل سيلا ويب.")
+            If enabled AndAlso Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM sila_web.UserAccess WITH(UPDLOCK,HOLDLOCK) WHERE UserNo=@u AND WebEnabled=1", "@u", userNo)) <> 1 Then Throw New InvalidOperationException("فعّل «سيلا ويب» للمستخدم أولًا؛ سيلا AI يعمل من داخل سيلا ويب.")
             ' The CASE has no ELSE, so disabling sets AiSeatUtc to NULL while enabling keeps any
             ' existing seat time.
-            SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.UserAccess SET AiEnabled=@e,AiSeatUtc=CASE WHEN @e=1 THEN AiSeatUtc END,AiSeatOverflow=0,UpdatedBy=@a,UpdatedAt=SYSUTCDATETIME() WHERE UserNo=@u", "@u", userNo, "@e", enabled, "@a", Actor)
+            VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.UserAccess SET AiEnabled=@e,AiSeatUtc=CASE WHEN @e=1 THEN AiSeatUtc END,AiSeatOverflow=0,UpdatedBy=@a,UpdatedAt=SYSUTCDATETIME() WHERE UserNo=@u", "@u", userNo, "@e", enabled, "@a", Actor)
             Audit(c, tx, If(enabled, "user_ai_enable", "user_ai_disable"), userNo.ToString(Globalization.CultureInfo.InvariantCulture))
             tx.Commit()
         End Using
@@ -345,7 +345,7 @@ Public NotInheritable Class SilaWebRepository
             ' Kind "Bot" marks the AI seat and anything else marks the web seat. A user without
             ' that access enabled is left unchanged. This runs without DemandAdmin and without a
             ' transaction.
-            SilaStoreRepository.Exec(c, Nothing, If(kind = "Bot", "UPDATE sila_web.UserAccess SET AiSeatUtc=SYSUTCDATETIME(),AiSeatOverflow=0 WHERE UserNo=@u AND AiEnabled=1", "UPDATE sila_web.UserAccess SET WebSeatUtc=SYSUTCDATETIME(),WebSeatOverflow=0 WHERE UserNo=@u AND WebEnabled=1"), "@u", userNo)
+            VelratoStoreRepository.Exec(c, Nothing, If(kind = "Bot", "UPDATE sila_web.UserAccess SET AiSeatUtc=SYSUTCDATETIME(),AiSeatOverflow=0 WHERE UserNo=@u AND AiEnabled=1", "UPDATE sila_web.UserAccess SET WebSeatUtc=SYSUTCDATETIME(),WebSeatOverflow=0 WHERE UserNo=@u AND WebEnabled=1"), "@u", userNo)
         End Using
     End Sub
 
@@ -353,7 +353,7 @@ Public NotInheritable Class SilaWebRepository
         Using c = Open()
             ' A result of 1 counts as enabled, which relies on UserAccess holding at most one row
             ' per user.
-            Return Convert.ToInt32(SilaStoreRepository.Scalar(c, Nothing, "SELECT COUNT(*) FROM sila_web.UserAccess WHERE UserNo=@u AND WebEnabled=1", "@u", userNo)) = 1
+            Return Convert.ToInt32(VelratoStoreRepository.Scalar(c, Nothing, "SELECT COUNT(*) FROM sila_web.UserAccess WHERE UserNo=@u AND WebEnabled=1", "@u", userNo)) = 1
         End Using
     End Function
 
@@ -361,7 +361,7 @@ Public NotInheritable Class SilaWebRepository
     Public Function SeatSummary() As DataRow
         Using c = Open()
             If Not SilaWebSeats.HasSeatColumns(c, Nothing) Then Return Nothing
-            Dim t = SilaStoreRepository.Table(c, Nothing, "SELECT SeatsRoute,SeatsWebTotal,SeatsWebFree,SeatsAiTotal,SeatsAiFree,SeatsOverflow,SeatsCheckedUtc FROM sila_web.Settings WHERE Id=1")
+            Dim t = VelratoStoreRepository.Table(c, Nothing, "SELECT SeatsRoute,SeatsWebTotal,SeatsWebFree,SeatsAiTotal,SeatsAiFree,SeatsOverflow,SeatsCheckedUtc FROM sila_web.Settings WHERE Id=1")
             ' Returns Nothing when the settings row is missing as well as when the seat columns
             ' are missing.
             Return If(t.Rows.Count = 1, t.Rows(0), Nothing)
@@ -375,7 +375,7 @@ Public NotInheritable Class SilaWebRepository
             If Not SilaWebSeats.HasSeatColumns(c, Nothing) Then Return names
             Dim sql = If(kind = "Bot", "SELECT u.UserName FROM sila_web.UserAccess a JOIN dbo.TblUser u ON u.UserNo=a.UserNo WHERE a.AiEnabled=1 AND a.AiSeatUtc IS NOT NULL ORDER BY a.UserNo",
                                        "SELECT u.UserName FROM sila_web.UserAccess a JOIN dbo.TblUser u ON u.UserNo=a.UserNo WHERE a.WebEnabled=1 AND a.WebSeatUtc IS NOT NULL ORDER BY a.UserNo")
-            For Each r As DataRow In SilaStoreRepository.Table(c, Nothing, sql).Rows
+            For Each r As DataRow In VelratoStoreRepository.Table(c, Nothing, sql).Rows
                 names.Add(Convert.ToString(r(0)).Trim())
             Next
         End Using

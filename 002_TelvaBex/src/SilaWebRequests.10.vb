@@ -164,8 +164,8 @@ Partial Public NotInheritable Class SilaWebRequests
                     sql.Append("ORDER BY b.DocumentDate DESC,b.FatoraID DESC,a.IDNumber DESC) ls")
                 End If
                 Dim tableData = If(capturedUtc.HasValue,
-                    SilaStoreRepository.Table(c, tx, sql.ToString(), "@t", account, "@c", currencyId, "@cap", capturedUtc.Value),
-                    SilaStoreRepository.Table(c, tx, sql.ToString(), "@t", account, "@c", currencyId))
+                    VelratoStoreRepository.Table(c, tx, sql.ToString(), "@t", account, "@c", currencyId, "@cap", capturedUtc.Value),
+                    VelratoStoreRepository.Table(c, tx, sql.ToString(), "@t", account, "@c", currencyId))
                 For Each saleRow As DataRow In tableData.Rows
                     Dim item = CInt(saleRow("ItemID"))
                     ' Items missing from TblItem get no entry. Null values are stored as Nothing.
@@ -193,7 +193,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Finds items with qualifying movement lines saved after the capture (NOT before). Only
         ' those items get a CostBefore entry. A null DocumentWait excludes the row.
         Dim sql = "SELECT DISTINCT CONVERT(bigint,a.ItemID) ItemID FROM dbo.TblFatoraHaraka a JOIN dbo.TblFatora b ON a.FatoraID=b.FatoraID AND a.DocumentType=b.DocumentType JOIN dbo.TblSheet s ON a.DocumentType=s.SheetID OUTER APPLY(SELECT TOP(1) r.CapturedUtc FROM sila_web.Request r WHERE r.Origin='desktop' AND r.SheetID=b.DocumentType AND r.DocumentID=b.FatoraID AND r.CapturedUtc IS NOT NULL) dr WHERE a.ItemID IN(" & String.Join(",", ids.Select(Function(i) i.ToString(Globalization.CultureInfo.InvariantCulture))) & ") AND s.DocumentType IN(2,3,6,14,16) AND a.KmiaShra>0 AND ISNULL(a.KmiaPay,0)=0 AND ISNULL(b.Del,0)<>1 AND ISNULL(b.DocumentWait,1)<>1 AND ISNULL(s.StopFatoraHaraka,0)<>1 AND NOT(" & DesktopCaptureBeforeSql & ")"
-        Dim tableData = SilaStoreRepository.Table(c, tx, sql, "@cap", rule.CapturedUtc.Value)
+        Dim tableData = VelratoStoreRepository.Table(c, tx, sql, "@cap", rule.CapturedUtc.Value)
         ' With no later movements there is nothing to look up.
         If tableData.Rows.Count = 0 Then Return
         For Each item In SilaInvoiceEntryService.DesktopCostsBeforeCapture(c, tx,
@@ -316,7 +316,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If nativeIds(i) = 0 AndAlso Not addedLines.Contains(line) Then
                 ' Rounds half to even, so 2.5 becomes 2.
                 Dim lineKmia = CLng(Math.Round(line.Kmia, MidpointRounding.ToEven))
-                Dim gifts = SilaStoreRepository.Table(c, tx, "SELECT ISNULL(g.ItemKmiaToGift,0) Threshold,ISNULL(g.ItemKmiaGift,0) GiftQty,g.ItemIDGift,gi.ItemName,ISNULL(gi.ItemCost,0) ItemCost,ISNULL(gi.ItemType,N'') ItemType,u.UnitID,ISNULL((SELECT TOP(1) StoreMelsavel FROM dbo.TblStoreItem WHERE ItemID=g.ItemIDGift AND StoreID=@s),0) StoreMelsavel FROM dbo.TblItemGift g JOIN dbo.TblItem gi ON gi.ItemID=g.ItemIDGift OUTER APPLY(SELECT TOP(1) UnitID FROM dbo.TblUnity WHERE ItemID=g.ItemIDGift AND UnitDefult=1) u WHERE g.ItemID=@i",
+                Dim gifts = VelratoStoreRepository.Table(c, tx, "SELECT ISNULL(g.ItemKmiaToGift,0) Threshold,ISNULL(g.ItemKmiaGift,0) GiftQty,g.ItemIDGift,gi.ItemName,ISNULL(gi.ItemCost,0) ItemCost,ISNULL(gi.ItemType,N'') ItemType,u.UnitID,ISNULL((SELECT TOP(1) StoreMelsavel FROM dbo.TblStoreItem WHERE ItemID=g.ItemIDGift AND StoreID=@s),0) StoreMelsavel FROM dbo.TblItemGift g JOIN dbo.TblItem gi ON gi.ItemID=g.ItemIDGift OUTER APPLY(SELECT TOP(1) UnitID FROM dbo.TblUnity WHERE ItemID=g.ItemIDGift AND UnitDefult=1) u WHERE g.ItemID=@i",
                                                       "@i", line.ItemId, "@s", store)
                 For Each r As DataRow In gifts.Rows
                     Dim threshold = CLng(Math.Round(CDec(r("Threshold")), MidpointRounding.ToEven))

@@ -86,7 +86,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 If rate = 0D Then
                     ' A line omitting the rate takes its currency's catalog
                     ' sarf rate.
-                    Dim catalog As Object = SilaStoreRepository.Scalar(c, tx,
+                    Dim catalog As Object = VelratoStoreRepository.Scalar(c, tx,
                         "SELECT CurrSarf FROM dbo.TblCurrency WHERE CurrID=@c AND ISNULL(Del,0)<>1",
                         "@c", currencyId)
                     If catalog Is Nothing OrElse IsDBNull(catalog) Then _
@@ -186,7 +186,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' Lines already bound to a stored row keep their name. Only new lines whose item
             ' type is "1" get the maintenance text.
             If nativeIds IsNot Nothing AndAlso index < nativeIds.Count AndAlso nativeIds(index) > 0 Then Continue For
-            Dim itemType As String = Convert.ToString(SilaStoreRepository.Scalar(c, tx,
+            Dim itemType As String = Convert.ToString(VelratoStoreRepository.Scalar(c, tx,
                 "SELECT ISNULL(ItemType,N'') FROM dbo.TblItem WHERE ItemID=@i", "@i", draft.Items(index).ItemId), CultureInfo.InvariantCulture)
             If itemType = "1" Then draft.Items(index).ItemName = ItemNamee
         Next index
@@ -203,7 +203,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If maintenance Is Nothing OrElse maintenance.CustomerName = Nothing Then Return
         ' The history table is optional. OBJECT_ID returns NULL when it is missing, and then
         ' no history is written.
-        If IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID('dbo.TblUserHitory')")) Then Return
+        If IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID('dbo.TblUserHitory')")) Then Return
         Dim details As String =
             maintenance.CustomerName & " | " & maintenance.CustomerMobile & " | " &
             maintenance.FixType & " | " & maintenance.FixerName & " | " & maintenance.Note
@@ -211,7 +211,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim description As String = ("تعديل بيانات الجهاز  في [ " & TextOf(sh, "SheetName").Trim() & " ] رقم: [ " & saved.FatoraID.ToString(CultureInfo.InvariantCulture) & " ]  إلى: [ " & details & " ] من سيلا ويب").Replace(",", "").Replace("'", "")
         ' DateTime.Now is read once, so the date and time columns describe the same instant.
         Dim eventAt As DateTime = DateTime.Now
-        SilaStoreRepository.Exec(c, tx, "INSERT dbo.TblUserHitory(DocumentType,DocumentID,HarakaType,EventDate,EventTime,HarakaWasf,UserNo,ComputerName) " &
+        VelratoStoreRepository.Exec(c, tx, "INSERT dbo.TblUserHitory(DocumentType,DocumentID,HarakaType,EventDate,EventTime,HarakaWasf,UserNo,ComputerName) " &
             "VALUES(@s,@d,@h,@date,@time,@w,@u,N'SilaWeb')",
             "@s", saved.DocumentType, "@d", saved.FatoraID, "@h", "تعديل بيانات جهاز",
             "@date", eventAt.Date, "@time", eventAt.TimeOfDay, "@w", description, "@u", user.UserNo)
@@ -254,7 +254,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' sp_executesql compiles the UPDATE only when both columns exist. The highest
         ' CustomerGroupID wins. A day count of 0 or NULL clears the date; otherwise 30 days
         ' gives DocumentDate plus 30.
-        SilaStoreRepository.Exec(c, tx,
+        VelratoStoreRepository.Exec(c, tx,
             "IF COL_LENGTH(N'dbo.TblFatora',N'EstehqaqDate') IS NOT NULL AND COL_LENGTH(N'dbo.TblCustomerGroup',N'CustomerEstehqaqDay') IS NOT NULL " &
             "EXEC sys.sp_executesql N'UPDATE f SET EstehqaqDate=CASE WHEN ISNULL(g.CustomerEstehqaqDay,0)=0 THEN NULL ELSE DATEADD(day,g.CustomerEstehqaqDay,f.DocumentDate) END " &
             "FROM dbo.TblFatora f CROSS APPLY(SELECT TOP(1) cg.CustomerEstehqaqDay FROM dbo.TblCustomerGroupTree gt JOIN dbo.TblCustomerGroup cg ON cg.CustomerGroupID=gt.CustomerGroupID WHERE gt.TreeID=@a ORDER BY gt.CustomerGroupID DESC) g WHERE f.FatoraID=@d AND f.DocumentType=@s',N'@a bigint,@d bigint,@s bigint',@a=@a,@d=@d,@s=@s",
@@ -276,7 +276,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' schema without the column turns the clear into a no-op.
         If value.Type = Newtonsoft.Json.Linq.JTokenType.Null Then
             If clearOnNull Then _
-                SilaStoreRepository.Exec(c, tx,
+                VelratoStoreRepository.Exec(c, tx,
                     "IF COL_LENGTH(N'dbo.TblFatora',N'DocumentDateTaslem') IS NOT NULL " &
                     "EXEC sys.sp_executesql N'UPDATE dbo.TblFatora SET DocumentDateTaslem=NULL WHERE FatoraID=@d AND DocumentType=@s',N'@d bigint,@s bigint',@d=@d,@s=@s",
                     "@d", documentId, "@s", sheetId)
@@ -292,13 +292,13 @@ Partial Public NotInheritable Class SilaWebRequests
                 {"yyyy-MM-dd", "yyyy-MM-ddTHH:mm", "yyyy-MM-ddTHH:mm:ss"},
                 CultureInfo.InvariantCulture, DateTimeStyles.None, result) Then _
             Throw New SilaWebRejection("WEB_DELIVERY_DATE_INVALID", "delivery_at")
-        Dim hasColumn As Object = SilaStoreRepository.Scalar(c, tx,
+        Dim hasColumn As Object = VelratoStoreRepository.Scalar(c, tx,
             "SELECT COL_LENGTH(N'dbo.TblFatora',N'DocumentDateTaslem')")
         ' COL_LENGTH is NULL when the column is missing. Setting a date is then rejected, not
         ' skipped.
         If hasColumn Is Nothing OrElse IsDBNull(hasColumn) Then _
             Throw New SilaWebRejection("WEB_KIND_NOT_AVAILABLE", "delivery_at")
-        Dim sheetDate As Object = SilaStoreRepository.Scalar(c, tx,
+        Dim sheetDate As Object = VelratoStoreRepository.Scalar(c, tx,
             "SELECT DocumentDate FROM dbo.TblFatora WHERE FatoraID=@d AND DocumentType=@s",
             "@d", documentId, "@s", sheetId)
         ' Any time on the document's own day passes, and only earlier days are rejected. If
@@ -306,7 +306,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If sheetDate IsNot Nothing AndAlso Not IsDBNull(sheetDate) AndAlso
            result < Convert.ToDateTime(sheetDate, CultureInfo.InvariantCulture).Date Then _
             Throw New SilaWebRejection("WEB_DELIVERY_DATE_INVALID", "delivery_at")
-        SilaStoreRepository.Exec(c, tx,
+        VelratoStoreRepository.Exec(c, tx,
             "EXEC sys.sp_executesql N'UPDATE dbo.TblFatora SET DocumentDateTaslem=@v WHERE FatoraID=@d AND DocumentType=@s',N'@v datetime,@d bigint,@s bigint',@v=@v,@d=@d,@s=@s",
             "@v", result, "@d", documentId, "@s", sheetId)
     End Sub
@@ -319,8 +319,8 @@ Partial Public NotInheritable Class SilaWebRequests
         ' The base currency reads the stored TreeMelsavel. Other currencies sum Currma-Currda
         ' over entries that are neither waiting nor deleted, and no rows gives 0.
         Dim value As Object = If(currencyId = BaseCurrency(c, tx),
-            SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(TreeMelsavel,0) FROM dbo.TblTree WHERE TreeID=@a", "@a", account),
-            SilaStoreRepository.Scalar(c, tx,
+            VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(TreeMelsavel,0) FROM dbo.TblTree WHERE TreeID=@a", "@a", account),
+            VelratoStoreRepository.Scalar(c, tx,
             "SELECT SUM(Currma-Currda) FROM dbo.TblQaid a WHERE TreeID=@a AND CurrID=@c AND a.DocumentWait<>1 AND a.Del<>1 GROUP BY CurrID",
             "@a", account, "@c", currencyId))
         If value Is Nothing OrElse IsDBNull(value) Then Return 0D
@@ -341,7 +341,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' so does a schema without customer groups.
         If kind <> 8 AndAlso kind <> 9 OrElse user.Can("inventory.skipmaxbalance.access") OrElse
            Not ObjectExists(c, tx, "dbo.TblCustomerGroupTree") Then Return
-        Dim value As Object = SilaStoreRepository.Scalar(c, tx,
+        Dim value As Object = VelratoStoreRepository.Scalar(c, tx,
             "SELECT (SELECT CustomerMaxMelsavel FROM dbo.TblCustomerGroup WHERE CustomerGroupID=(SELECT TOP(1) gt.CustomerGroupID FROM dbo.TblCustomerGroupTree gt WHERE gt.TreeID=t.TreeID AND t.Del<>1 ORDER BY gt.CustomerGroupID DESC)) FROM dbo.TblTree t WHERE t.TreeID=@a",
             "@a", account)
         If value Is Nothing OrElse IsDBNull(value) Then Return
@@ -406,7 +406,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Availability and writability are checked before the payload is read or anything is
         ' written.
         SilaWebAvailability.RequireAvailable()
-        SilaStoreRepository.DemandWritable(c, tx)
+        VelratoStoreRepository.DemandWritable(c, tx)
         Dim desktop As Boolean = IsDesktopRow(row)
         If desktop Then
             Dim shortcut As Outcome = DesktopPrepare(c, tx, row)
@@ -471,7 +471,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 If(family = LockFamilyInvoice, "FatoraID",
                 If(family = LockFamilyReceipt, "EsalID", "DocumentID"))
             ' Error 51000 is raised unless exactly one row was stamped.
-            SilaStoreRepository.Exec(c, tx,
+            VelratoStoreRepository.Exec(c, tx,
                 "UPDATE dbo." & table & " SET DocumentClassification=@level WHERE DocumentType=@s AND " &
                 idColumn & "=@d; IF @@ROWCOUNT<>1 THROW 51000,N'WEB_DOCUMENT_NOT_FOUND',1;",
                 "@level", CByte(requestUser.RequestedClassification.Value), "@s", result.SheetID, "@d", result.DocumentID)

@@ -176,7 +176,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If IsDBNull(request("OfflineRef")) Then
                 ' "OfflineRef IS NULL" makes the first writer win if two workers stamp the same
                 ' request.
-                SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.Request SET OfflineDevice=@d,OfflineRef=@r,CapturedUtc=@u WHERE RequestID=@id AND OfflineRef IS NULL",
+                VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.Request SET OfflineDevice=@d,OfflineRef=@r,CapturedUtc=@u WHERE RequestID=@id AND OfflineRef IS NULL",
                     New Object() {"@d", offline.Device, "@r", offline.Ref, "@u", offline.CapturedUtc, "@id", DirectCast(request("RequestID"), Guid)})
                 Return
             End If
@@ -199,7 +199,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' UPDLOCK and HOLDLOCK keep the matching range locked until the transaction ends, so
             ' two retries of one offline ref queue here instead of both saving a document. Only
             ' finished requests that produced a document count, and the oldest comes first.
-            found = SilaStoreRepository.Table(c, tx, "SELECT TOP(20) State,ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID,ISNULL(DocumentNo,N'') DocumentNo,ISNULL(QaidID,0) QaidID," & resultColumn & ",PayloadHash FROM sila_web.Request WITH(UPDLOCK,HOLDLOCK) WHERE OfflineDevice=@d AND OfflineRef=@r AND Kind=@k AND RequestID<>@id AND State IN('done','awaiting_approval') AND ISNULL(DocumentID,0)>0 ORDER BY ProcessedUtc",
+            found = VelratoStoreRepository.Table(c, tx, "SELECT TOP(20) State,ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID,ISNULL(DocumentNo,N'') DocumentNo,ISNULL(QaidID,0) QaidID," & resultColumn & ",PayloadHash FROM sila_web.Request WITH(UPDLOCK,HOLDLOCK) WHERE OfflineDevice=@d AND OfflineRef=@r AND Kind=@k AND RequestID<>@id AND State IN('done','awaiting_approval') AND ISNULL(DocumentID,0)>0 ORDER BY ProcessedUtc",
                 New Object() {"@d", offline.Device, "@r", offline.Ref, "@k", CStr(request("Kind")), "@id", DirectCast(request("RequestID"), Guid)})
             If found.Rows.Count > 0 AndAlso Not IsDBNull(payloadHash) Then
                 Dim matchRow As Integer = -1
@@ -233,7 +233,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 ' The column is checked with COL_LENGTH and the query runs through sp_executesql,
                 ' so a table without OfflineRef gives no rows instead of failing to compile. This
                 ' finds documents whose request rows no longer match.
-                found = SilaStoreRepository.Table(c, tx, "IF COL_LENGTH(N'dbo." & docTable & "',N'OfflineRef') IS NOT NULL EXEC sys.sp_executesql N'SELECT TOP(1) CASE WHEN ISNULL(d.DocumentWait,0)=1 THEN ''awaiting_approval'' ELSE ''done'' END State,d.DocumentType SheetID,d." & docIdColumn & " DocumentID,ISNULL(d.DocumentNo,N'''') DocumentNo,ISNULL(d.QaidID,0) QaidID FROM dbo." & docTable & " d WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblSheet s ON s.SheetID=d.DocumentType WHERE d.OfflineRef=@r AND s.DocumentType=@k AND ISNULL(d.Del,0)<>1 ORDER BY d." & docIdColumn & "',N'@r nvarchar(40),@k bigint',@r=@r,@k=@k",
+                found = VelratoStoreRepository.Table(c, tx, "IF COL_LENGTH(N'dbo." & docTable & "',N'OfflineRef') IS NOT NULL EXEC sys.sp_executesql N'SELECT TOP(1) CASE WHEN ISNULL(d.DocumentWait,0)=1 THEN ''awaiting_approval'' ELSE ''done'' END State,d.DocumentType SheetID,d." & docIdColumn & " DocumentID,ISNULL(d.DocumentNo,N'''') DocumentNo,ISNULL(d.QaidID,0) QaidID FROM dbo." & docTable & " d WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblSheet s ON s.SheetID=d.DocumentType WHERE d.OfflineRef=@r AND s.DocumentType=@k AND ISNULL(d.Del,0)<>1 ORDER BY d." & docIdColumn & "',N'@r nvarchar(40),@k bigint',@r=@r,@k=@k",
                     New Object() {"@r", offline.Ref, "@k", kind})
             End If
         End If
@@ -243,7 +243,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' request that produced that document. A null or equal hash accepts it, and finding no
         ' requests accepts it too.
         If Not found.Columns.Contains("PayloadHash") AndAlso Not IsDBNull(payloadHash) Then
-            Dim hashes As DataTable = SilaStoreRepository.Table(c, tx, "SELECT PayloadHash FROM sila_web.Request WHERE SheetID=@s AND DocumentID=@d AND Kind=@k AND RequestID<>@id AND State IN('done','awaiting_approval')",
+            Dim hashes As DataTable = VelratoStoreRepository.Table(c, tx, "SELECT PayloadHash FROM sila_web.Request WHERE SheetID=@s AND DocumentID=@d AND Kind=@k AND RequestID<>@id AND State IN('done','awaiting_approval')",
                 New Object() {"@s", Convert.ToInt64(NumberOf(found.Rows(0), "SheetID")), "@d", Convert.ToInt64(NumberOf(found.Rows(0), "DocumentID")), "@k", CStr(request("Kind")), "@id", DirectCast(request("RequestID"), Guid)})
             If hashes.Rows.Count > 0 Then
                 Dim matched As Boolean = False
@@ -311,7 +311,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                        Optional extra As JObject = Nothing)
         ' The ref is stamped on the document so that a later lookup in the document table finds it
         ' even without a request row.
-        SilaStoreRepository.Exec(c, tx, "IF COL_LENGTH(N'dbo." & table & "',N'OfflineRef') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo." & table & " SET OfflineRef=@r WHERE " & idColumn & "=@d AND DocumentType=@s',N'@r nvarchar(40),@d bigint,@s bigint',@r=@r,@d=@d,@s=@s",
+        VelratoStoreRepository.Exec(c, tx, "IF COL_LENGTH(N'dbo." & table & "',N'OfflineRef') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo." & table & " SET OfflineRef=@r WHERE " & idColumn & "=@d AND DocumentType=@s',N'@r nvarchar(40),@d bigint,@s bigint',@r=@r,@d=@d,@s=@s",
             New Object() {"@r", offline.Ref, "@d", documentId, "@s", sheetId})
         Dim json As JObject = OfflineJson(offline)
         If extra IsNot Nothing Then

@@ -21,7 +21,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' ResultJson select through sp_executesql, so a database without that column still
         ' compiles the batch and returns NULL instead.
         Dim table As DataTable = If(IsDesktopRow(request),
-            SilaStoreRepository.Table(c, tx, "SELECT State,ISNULL(DocumentID,0) DocumentID," &
+            VelratoStoreRepository.Table(c, tx, "SELECT State,ISNULL(DocumentID,0) DocumentID," &
                                   If(request.Table.Columns.Contains("ResultJson"),
                                      "ResultJson", "CAST(NULL AS nvarchar(max)) ResultJson") &
                                   " FROM sila_web.Request WHERE RequestID=@r AND Kind=@k" &
@@ -29,7 +29,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                   "@r", ref, "@k", kind,
                                   "@d", Convert.ToString(request("OfflineDevice"),
                                                           CultureInfo.InvariantCulture)),
-            SilaStoreRepository.Table(c, tx, "IF COL_LENGTH(N'sila_web.Request',N'ResultJson') " &
+            VelratoStoreRepository.Table(c, tx, "IF COL_LENGTH(N'sila_web.Request',N'ResultJson') " &
                                   "IS NULL SELECT State,ISNULL(DocumentID,0) DocumentID," &
                                   "CAST(NULL AS nvarchar(max)) ResultJson FROM sila_web.Request " &
                                   "WHERE RequestID=@r AND Kind=@k AND UserNo=@u " &
@@ -175,7 +175,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' yields NULL when the table is absent, and then nothing is written.
         If prepared.Draft.Items.Any(Function(l) l.Serials IsNot Nothing AndAlso
                 l.Serials.Count > 0) AndAlso Not IsDBNull(
-            SilaStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID('dbo.TblUserHitory')")) Then
+            VelratoStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID('dbo.TblUserHitory')")) Then
             Dim sheetName As String = TextOf(prepared.SheetRow, "SheetName").Trim()
             ' One timestamp is taken for the whole invoice, so all its serial rows share the same
             ' date and time.
@@ -191,7 +191,7 @@ Partial Public NotInheritable Class SilaWebRequests
                             " ] من سيلا ويب").Replace(",", "").Replace("'", "")
                     ' DocumentType and DocumentID are always written as 0. The invoice number
                     ' appears only inside HarakaWasf.
-                    SilaStoreRepository.Exec(c, tx, "INSERT dbo.TblUserHitory(DocumentType," &
+                    VelratoStoreRepository.Exec(c, tx, "INSERT dbo.TblUserHitory(DocumentType," &
                                           "DocumentID,HarakaType,EventDate,EventTime,HarakaWasf,UserNo,ComputerName) " &
                                           "VALUES(0,0,@h,@date,@time,@w,@u,N'SilaWeb')",
                                           "@h", "إضافة رقم تسلسلي", "@date", now.Date, "@time", now.TimeOfDay, "@w", hitoryParam, "@u", user.UserNo)

@@ -20,7 +20,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If categoryId > 0 Then
             ' The OBJECT_ID guard returns NULL when the category table is missing. A category is
             ' then refused in the same way as an unknown or deleted one.
-            Dim treeOfCategory = SilaStoreRepository.Scalar(c, tx,
+            Dim treeOfCategory = VelratoStoreRepository.Scalar(c, tx,
                 "IF OBJECT_ID(N'dbo.TblAccountTxnCategory',N'U') IS NULL SELECT NULL ELSE SELECT TOP(1) TreeID FROM dbo.TblAccountTxnCategory WHERE CategoryID=@k AND Del=0",
                 "@k", categoryId)
             If treeOfCategory Is Nothing OrElse IsDBNull(treeOfCategory) OrElse Convert.ToInt64(treeOfCategory, CultureInfo.InvariantCulture) <= 0 Then
@@ -201,7 +201,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' Without desktop acceptance, the account must be a single live, unhidden leaf with no
             ' live child accounts.
             If Not DesktopAccountAccepted(c, tx, accountId, path & "account_id") AndAlso
-               Convert.ToInt32(SilaStoreRepository.Scalar(c, tx,
+               Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx,
                 "SELECT COUNT(*) FROM dbo.TblTree t WHERE t.TreeID=@a AND ISNULL(t.Del,0)=0 AND ISNULL(t.HideTree,0)=0 " &
                 "AND NOT EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)=0)",
                 "@a", accountId)) <> 1 Then _
@@ -278,11 +278,11 @@ Partial Public NotInheritable Class SilaWebRequests
     End Function
 
     Private Shared Function CountOf(c As SqlConnection, tx As SqlTransaction, sql As String, ParamArray pairs() As Object) As Integer
-        Return Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, sql, pairs), CultureInfo.InvariantCulture)
+        Return Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, sql, pairs), CultureInfo.InvariantCulture)
     End Function
 
     Private Shared Function ObjectExists(c As SqlConnection, tx As SqlTransaction, name As String) As Boolean
-        Dim value = SilaStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID(@n)", "@n", name)
+        Dim value = VelratoStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID(@n)", "@n", name)
         Return value IsNot Nothing AndAlso Not IsDBNull(value)
     End Function
 
@@ -298,7 +298,7 @@ Partial Public NotInheritable Class SilaWebRequests
         End If
         If outcome.DocumentID <= 0 OrElse outcome.SheetID <= 0 OrElse Not ObjectExists(c, tx, "sila_web.DocumentOrigin") Then Return
         ' IF NOT EXISTS keeps the first origin, so a repeated request does not add a second row.
-        SilaStoreRepository.Exec(c, tx,
+        VelratoStoreRepository.Exec(c, tx,
             "IF NOT EXISTS(SELECT 1 FROM sila_web.DocumentOrigin WHERE SheetID=@s AND DocumentID=@d) " &
             "INSERT sila_web.DocumentOrigin(SheetID,DocumentID,Family,UserNo,RequestID) " &
             "VALUES(@s,@d,@f,@u,@r)",
@@ -330,7 +330,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim documentId As Integer = CInt(NumberOf(h, "FatoraID"))
         ' UPDLOCK with HOLDLOCK keeps these line rows locked until the transaction ends, so the
         ' checks below still hold when the edit is written.
-        Dim lines = SilaStoreRepository.Table(c, tx,
+        Dim lines = VelratoStoreRepository.Table(c, tx,
             "SELECT ISNULL(HideRow,0) HideRow,ISNULL(ItemAlKhasm,0) ItemAlKhasm,ISNULL(IsEntajRow,0) IsEntajRow " &
             "FROM dbo.TblFatoraHaraka WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@d AND DocumentType=@s",
             "@d", documentId, "@s", sheetId)
@@ -346,7 +346,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Sub DemandDesktopLinesNamed(c As SqlConnection, tx As SqlTransaction, body As JObject,
                                                sheetId As Integer, documentId As Integer)
         Dim visible As New HashSet(Of Long)
-        For Each row As DataRow In SilaStoreRepository.Table(c, tx,
+        For Each row As DataRow In VelratoStoreRepository.Table(c, tx,
             "SELECT IDNumber FROM dbo.TblFatoraHaraka WHERE FatoraID=@d AND DocumentType=@s AND ISNULL(HideRow,0)=0",
             "@d", documentId, "@s", sheetId).Rows
             visible.Add(Convert.ToInt64(row("IDNumber"), CultureInfo.InvariantCulture))
@@ -426,7 +426,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' instead of a rejection.
         If Not Regex.IsMatch(coreFunction, "^v1_core_(invoice|receipt|journal|financialtxn)_stamp$") Then _
             Throw New InvalidOperationException("WEB_STAMP_FUNCTION")
-        Dim editStamp As String = Convert.ToString(SilaStoreRepository.Scalar(c, tx,
+        Dim editStamp As String = Convert.ToString(VelratoStoreRepository.Scalar(c, tx,
             "SELECT TOP(1) EditStamp FROM sila_web." & coreFunction & "(@s,@d)", "@s", sheetId, "@d", documentId), CultureInfo.InvariantCulture)
         ' The comparison is ordinal. If the stamp function returns no row or NULL, the stored
         ' value becomes "" and any submitted stamp is reported as changed.

@@ -12,7 +12,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If kind = 1 Then Return True ' فاتورة المبيعات لها مسار موافقة إلكترونية
         If (kind = 5 OrElse kind = 13 OrElse kind = 17 OrElse kind = 18) Then Return True ' تسويات كميات (صرف جرد/وارد جرد/محسوب/عينة) — شاشة «إضافة فاتورة» على الويب
         If Array.IndexOf(WebPostableKinds, kind) < 0 Then Return False
-        Dim pur As Object = SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(Fatora_Masrof,0) FROM dbo.TblSheet WHERE SheetID=@s", "@s", sheetId)
+        Dim pur As Object = VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(Fatora_Masrof,0) FROM dbo.TblSheet WHERE SheetID=@s", "@s", sheetId)
         If pur Is Nothing OrElse IsDBNull(pur) Then Return False
         ' A sheet with a nonzero Fatora_Masrof blocks web posting only for kinds above 4. For
         ' example, kind 3 on such a sheet passes this check, but kind 6 returns False.
@@ -65,7 +65,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' UPDLOCK,HOLDLOCK keeps the header row locked until the transaction ends, so two requests
         ' on the same document run one after the other. The posting lock is taken before this read
         ' so every caller locks in the same order.
-        Dim head As DataTable = SilaStoreRepository.Table(c, tx, "SELECT f.*,s.DocumentType AS FormType FROM dbo.TblFatora f WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType WHERE f.FatoraID=@d AND f.DocumentType=@s", "@d", documentId, "@s", sheetId)
+        Dim head As DataTable = VelratoStoreRepository.Table(c, tx, "SELECT f.*,s.DocumentType AS FormType FROM dbo.TblFatora f WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType WHERE f.FatoraID=@d AND f.DocumentType=@s", "@d", documentId, "@s", sheetId)
         ' Del=1 is reported as not found. Del=2 passes here and is refused later as locked in
         ' DemandInvoiceMutable.
         If head.Rows.Count <> 1 OrElse NumberOf(head.Rows(0), "Del") = 1 Then Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
@@ -86,7 +86,7 @@ Partial Public NotInheritable Class SilaWebRequests
         End If
         ' The count is discarded. The query runs only to lock the line rows, which stay locked
         ' until the transaction ends.
-        SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblFatoraHaraka WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@d AND DocumentType=@s", "@d", documentId, "@s", sheetId)
+        VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblFatoraHaraka WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@d AND DocumentType=@s", "@d", documentId, "@s", sheetId)
 
         Dim sheetRow As DataRow = Sheet(c, tx, user, sheetId, kind)
 
@@ -267,7 +267,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Sub MarkReservation(c As SqlConnection, tx As SqlTransaction,
                                        sheetId As Long, documentId As Long)
 
-        SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET FatoraType=2 WHERE FatoraID=@d AND DocumentType=@s",
+        VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET FatoraType=2 WHERE FatoraID=@d AND DocumentType=@s",
             "@d", documentId, "@s", sheetId)
     End Sub
 
@@ -292,7 +292,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 Dim nl As Long = NativeLineIdOf(ln, "lines[" + uiIdx.ToString(CultureInfo.InvariantCulture) + "].")
                 If nl > 0 Then keptP.Add(nl)
             Next
-            For Each row As DataRow In SilaStoreRepository.Table(c, tx, "SELECT IDNumber FROM dbo.TblFatoraHaraka WHERE FatoraID=@d AND DocumentType=@s AND ISNULL(HideRow,0)=0",
+            For Each row As DataRow In VelratoStoreRepository.Table(c, tx, "SELECT IDNumber FROM dbo.TblFatoraHaraka WHERE FatoraID=@d AND DocumentType=@s AND ISNULL(HideRow,0)=0",
                                              "@d", t.DocumentID, "@s", t.SheetID).Rows
                 If Not keptP.Contains(Convert.ToInt64(row("IDNumber"), CultureInfo.InvariantCulture)) Then Throw New SilaWebRejection("WEB_REMOVE_LINE_NOT_ALLOWED", "lines")
             Next
@@ -312,7 +312,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 If idTok IsNot Nothing AndAlso Long.TryParse(CStr(idTok), NumberStyles.None, CultureInfo.InvariantCulture, itemId) Then keptItems.Add(itemId)
             Next
         End If
-        For Each row As DataRow In SilaStoreRepository.Table(c, tx, "SELECT ItemID FROM dbo.TblFatoraHaraka WHERE FatoraID=@d AND DocumentType=@s AND ISNULL(HideRow,0)=0 ORDER BY IDNumber",
+        For Each row As DataRow In VelratoStoreRepository.Table(c, tx, "SELECT ItemID FROM dbo.TblFatoraHaraka WHERE FatoraID=@d AND DocumentType=@s AND ISNULL(HideRow,0)=0 ORDER BY IDNumber",
                                          "@d", t.DocumentID, "@s", t.SheetID).Rows
             Dim itemId As Long = CLng(NumberOf(row, "ItemID"))
             If Not keptItems.Remove(itemId) Then Throw New SilaWebRejection("WEB_REMOVE_LINE_NOT_ALLOWED", "lines")
@@ -378,7 +378,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 Demand(user, SilaPermissionCatalog.DocumentPermissionKey(target.Kind, "approve"), "document_id")
                 DemandInvoiceMutable(c, tx, target)
                 DemandStamp(c, tx, "v1_core_invoice_stamp", target.SheetID, target.DocumentID, body)
-                SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET FatoraType=1 WHERE FatoraID=@d AND DocumentType=@s", "@d", target.DocumentID, "@s", target.SheetID)
+                VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET FatoraType=1 WHERE FatoraID=@d AND DocumentType=@s", "@d", target.DocumentID, "@s", target.SheetID)
                 SilaInvoiceEntryService.ApplyWebCarStateForDocument(c, tx, CInt(user.UserNo), target.SheetID, target.DocumentID,
                                                             SilaInvoiceEntryService.WebCarStateMode.Saved)
                 SilaInvoiceEntryService.ApplyWebBarcodeStateForDocument(c, tx, CInt(user.UserNo), target.SheetID, target.DocumentID,
@@ -402,7 +402,7 @@ Partial Public NotInheritable Class SilaWebRequests
         approveDims.BudgetAck = OptionalBool(body, "budget_ack", "budget_ack")
 
         If target.Kind = 1 Then
-            Dim apCost As Decimal = Convert.ToDecimal(SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(SUM(ISNULL(ItemCost,0)*ISNULL(Kmia,0)),0) FROM dbo.TblFatoraHaraka WHERE FatoraID=@d AND DocumentType=@s",
+            Dim apCost As Decimal = Convert.ToDecimal(VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(SUM(ISNULL(ItemCost,0)*ISNULL(Kmia,0)),0) FROM dbo.TblFatoraHaraka WHERE FatoraID=@d AND DocumentType=@s",
                                                 "@d", target.DocumentID, "@s", target.SheetID), CultureInfo.InvariantCulture)
             DemandInvoiceBudget(c, tx, user, approveDims, apCost, target.SheetID, target.DocumentID, "project_item_id")
         End If
@@ -410,7 +410,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If shiftApprove > 0 Then
             ' A shift is stamped only on a document that has none, so an existing ShiftID is never
             ' overwritten.
-            SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET ShiftID=@sh WHERE FatoraID=@d AND DocumentType=@s AND ISNULL(ShiftID,0)=0", "@sh", shiftApprove, "@d", target.DocumentID, "@s", target.SheetID)
+            VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET ShiftID=@sh WHERE FatoraID=@d AND DocumentType=@s AND ISNULL(ShiftID,0)=0", "@sh", shiftApprove, "@d", target.DocumentID, "@s", target.SheetID)
         End If
         Dim saved As VelratoInvoiceEntrySaveResult = SilaInvoiceEntryService.ApproveWebInvoice(c, tx, target.SheetID, target.DocumentID, CInt(user.UserNo))
         TagInvoice(c, tx, target.SheetID, target.DocumentID, approveDims, False)
@@ -419,7 +419,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' A checkout sent with the request but not handled on its own above is written after
         ' approval.
         If coPresent Then WriteHotelCheckout(c, tx, target, coHeader)
-        If finalizeReservation Then SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET FatoraType=1 WHERE FatoraID=@d AND DocumentType=@s", "@d", target.DocumentID, "@s", target.SheetID)
+        If finalizeReservation Then VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET FatoraType=1 WHERE FatoraID=@d AND DocumentType=@s", "@d", target.DocumentID, "@s", target.SheetID)
         If target.Kind = 1 OrElse target.Kind = 3 Then SilaInvoiceEntryService.ApplyWebCarStateForDocument(c, tx, CInt(user.UserNo), target.SheetID, target.DocumentID,
                                                             SilaInvoiceEntryService.WebCarStateMode.Saved)
         If target.Kind = 1 OrElse target.Kind = 3 Then SilaInvoiceEntryService.ApplyWebBarcodeStateForDocument(c, tx, CInt(user.UserNo), target.SheetID,

@@ -11,13 +11,13 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Sub PreserveReceiptDraft(
         c As SqlConnection, tx As SqlTransaction, sheet As Long,
         receipt As Long, journal As Long, baseCurrency As Integer)
-        SilaStoreRepository.Exec(c, tx,
+        VelratoStoreRepository.Exec(c, tx,
             "UPDATE dbo.TblEsal SET DocumentWait=1 WHERE EsalID=@id AND DocumentType=@s; " &
             "UPDATE dbo.TblQaidNo SET DocumentWait=1 WHERE QaidID=@q; " &
             "UPDATE dbo.TblQaid SET DocumentWait=1 WHERE QaidID=@q;",
             "@id", receipt, "@s", sheet, "@q", journal)
         SilaInventoryAtomicOperations.RefreshJournal(journal, c, tx)
-        For Each currencyRow As DataRow In SilaStoreRepository.Table(c, tx,
+        For Each currencyRow As DataRow In VelratoStoreRepository.Table(c, tx,
             "SELECT DISTINCT CurrID FROM dbo.TblQaid WHERE QaidID=@q", "@q", journal).Rows
             SilaInventoryAtomicOperations.RefreshCurrencyCost(
                 Convert.ToInt64(NumberOf(currencyRow, "CurrID")), baseCurrency, c, tx)
@@ -39,7 +39,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Optional justSaved As Boolean = False) As DocTarget
         Dim sheetID As Integer = Id(body, "sheet_id", "sheet_id", True)
         Dim documentID As Integer = Id(body, "document_id", "document_id", True)
-        Dim dt As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim dt As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT n.*,s.DocumentType AS FormType FROM dbo.TblQaidNo n WITH(UPDLOCK,HOLDLOCK) " &
             "JOIN dbo.TblSheet s ON s.SheetID=n.DocumentType " &
             "WHERE n.DocumentType=@s AND n.DocumentID=@d AND ISNULL(n.Del,0)<>1",
@@ -75,7 +75,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' The count is discarded. The query runs only so that UPDLOCK/HOLDLOCK take update locks
         ' on the journal lines for the rest of the transaction, as well as on the header read
         ' above.
-        SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblQaid WITH(UPDLOCK,HOLDLOCK) WHERE QaidID=@q", "@q", t.QaidID)
+        VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblQaid WITH(UPDLOCK,HOLDLOCK) WHERE QaidID=@q", "@q", t.QaidID)
         Return t
     End Function
     ''' <summary>
@@ -97,7 +97,7 @@ Partial Public NotInheritable Class SilaWebRequests
         DemandStamp(c, tx, "v1_core_journal_stamp", doc.SheetID, doc.DocumentID, body)
         ' The first line by IDNumber supplies the cost-tree, currency and rate defaults for the
         ' rebuilt draft. With no lines left, all three become 0.
-        Dim existing As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim existing As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT TOP(1) ISNULL(TreeCostID,0) TreeCostID,ISNULL(CurrID,0) CurrID,ISNULL(CurrSarf,0) CurrSarf " &
             "FROM dbo.TblQaid WHERE QaidID=@q ORDER BY IDNumber", "@q", doc.QaidID)
         Dim remoteTreeID As Integer = If(existing.Rows.Count = 0, 0, CInt(NumberOf(existing.Rows(0), "TreeCostID")))
@@ -110,7 +110,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' The project/item pairs are read before ReplaceWebJournal rewrites the lines. After the
         ' replace, these old values would be gone.
         Dim existingPairs As New HashSet(Of String)(StringComparer.Ordinal)
-        For Each pairRow As DataRow In SilaStoreRepository.Table(c, tx,
+        For Each pairRow As DataRow In VelratoStoreRepository.Table(c, tx,
             "SELECT DISTINCT ISNULL(ProjectID,0) P,ISNULL(ProjectItemID,0) I " &
             "FROM dbo.TblQaid WHERE QaidID=@q", "@q", doc.QaidID).Rows
             existingPairs.Add(PairKey(Convert.ToInt64(NumberOf(pairRow, "P")),
@@ -181,7 +181,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ElseIf doc.Kind = 5 OrElse doc.Kind = 13 OrElse doc.Kind = 17 OrElse doc.Kind = 18 Then
             ' These kinds are suspended by setting the waiting flag directly, with edit user and
             ' time, without the lifecycle service.
-            SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET DocumentWait=1,EditUser=@u,EditDate=GETDATE(),EditTime=CONVERT(varchar(8),GETDATE(),108) WHERE FatoraID=@d AND DocumentType=@s",
+            VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET DocumentWait=1,EditUser=@u,EditDate=GETDATE(),EditTime=CONVERT(varchar(8),GETDATE(),108) WHERE FatoraID=@d AND DocumentType=@s",
                 "@u", user.UserNo, "@d", doc.DocumentID, "@s", doc.SheetID)
         Else
             SilaInvoiceEntryService.UnpostWebLegacyDocument(
@@ -243,7 +243,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If Not SkipBalances(c, tx) Then SilaInventoryAtomicOperations.RefreshJournal(doc.QaidID, c, tx)
         ' The cost is refreshed once for each distinct currency on the live lines, after the
         ' balances.
-        For Each currency As DataRow In SilaStoreRepository.Table(c, tx,
+        For Each currency As DataRow In VelratoStoreRepository.Table(c, tx,
             "SELECT DISTINCT CurrID FROM dbo.TblQaid WHERE QaidID=@q AND ISNULL(Del,0)<>1",
             "@q", doc.QaidID).Rows
             SilaReceiptEntryService.RecalculateCurrencyCost(
@@ -266,7 +266,7 @@ Partial Public NotInheritable Class SilaWebRequests
     End Function
     Private Shared Function PostJournalTarget(c As SqlConnection, tx As SqlTransaction,
             user As WebUser, t As DocTarget) As Outcome
-        Dim totals As DataRow = SilaStoreRepository.Table(c, tx,
+        Dim totals As DataRow = VelratoStoreRepository.Table(c, tx,
             "SELECT COUNT(*) N,ISNULL(SUM(ma),0) Ma,ISNULL(SUM(da),0) Da," &
             "ISNULL(SUM(Currma),0) CMa,ISNULL(SUM(Currda),0) CDa," &
             "ISNULL(SUM(CASE WHEN ISNULL(CurrID,0)<>@base THEN 1 ELSE 0 END),0) ForeignLines " &
@@ -279,7 +279,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 Then Throw New SilaWebRejection("WEB_JOURNAL_NOT_BALANCED", "lines")
         Dim sh As Long = OpenShift(c, tx, user, Nothing)
         ' The current shift is stamped only when the header has none. An existing shift is kept.
-        If sh > 0 Then SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaidNo SET ShiftID=@sh WHERE QaidID=@q AND ISNULL(ShiftID,0)=0", "@sh", sh, "@q", t.QaidID)
+        If sh > 0 Then VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaidNo SET ShiftID=@sh WHERE QaidID=@q AND ISNULL(ShiftID,0)=0", "@sh", sh, "@q", t.QaidID)
         ' Posting state 0 means posted. NO_PERSISTED_LINES is reported as missing lines, and any
         ' other error as a concurrent change.
         Dim postingStateError As String =
@@ -288,7 +288,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If postingStateError = "NO_PERSISTED_LINES" Then Throw New SilaWebRejection("WEB_LINES_REQUIRED", "lines")
         If postingStateError <> "" Then Throw New SilaWebRejection("WEB_DOCUMENT_CHANGED", "document_id")
         If Not SkipBalances(c, tx) Then SilaInventoryAtomicOperations.RefreshJournal(t.QaidID, c, tx)
-        Dim currValue As Object = SilaStoreRepository.Scalar(c, tx,
+        Dim currValue As Object = VelratoStoreRepository.Scalar(c, tx,
             "SELECT TOP(1) ISNULL(CurrID,0) FROM dbo.TblQaid WHERE QaidID=@q AND ISNULL(Del,0)<>1 ORDER BY IDNumber",
             "@q", t.QaidID)
         If currValue IsNot Nothing AndAlso Not IsDBNull(currValue) Then SilaReceiptEntryService.RecalculateCurrencyCost(c, tx, Convert.ToInt32(currValue, CultureInfo.InvariantCulture), BaseCurrency(c, tx))
@@ -309,7 +309,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim stampSurface As String
         Select Case family
             Case LockFamilyInvoice
-                Dim dt As DataTable = SilaStoreRepository.Table(c, tx,
+                Dim dt As DataTable = VelratoStoreRepository.Table(c, tx,
                     "SELECT f.*,s.DocumentType AS FormType FROM dbo.TblFatora f WITH(UPDLOCK,HOLDLOCK) " &
                     "JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType WHERE f.FatoraID=@d AND f.DocumentType=@s",
                     "@d", documentID, "@s", sheetID)
@@ -329,7 +329,7 @@ Partial Public NotInheritable Class SilaWebRequests
                         "." & kindSheet.ToString(CultureInfo.InvariantCulture), lock)
                 stampSurface = "v1_core_invoice_stamp"
             Case LockFamilyReceipt
-                Dim dt As DataTable = SilaStoreRepository.Table(c, tx,
+                Dim dt As DataTable = VelratoStoreRepository.Table(c, tx,
                     "SELECT e.*,s.DocumentType AS FormType FROM dbo.TblEsal e WITH(UPDLOCK,HOLDLOCK) " &
                     "JOIN dbo.TblSheet s ON s.SheetID=e.DocumentType " &
                     "WHERE e.EsalID=@d AND e.DocumentType=@s AND ISNULL(e.Del,0)<>1",
@@ -345,7 +345,7 @@ Partial Public NotInheritable Class SilaWebRequests
                         "." & kindSheet.ToString(CultureInfo.InvariantCulture), lock)
                 stampSurface = "v1_core_receipt_stamp"
             Case Else
-                Dim dt As DataTable = SilaStoreRepository.Table(c, tx,
+                Dim dt As DataTable = VelratoStoreRepository.Table(c, tx,
                     "SELECT n.*,s.DocumentType AS FormType FROM dbo.TblQaidNo n WITH(UPDLOCK,HOLDLOCK) " &
                     "JOIN dbo.TblSheet s ON s.SheetID=n.DocumentType " &
                     "WHERE n.DocumentType=@s AND n.DocumentID=@d AND ISNULL(n.Del,0)<>1",
@@ -383,7 +383,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' currently 0 (or NULL) is flipped to 1. A row already in the target state matches nothing
         ' and the call fails.
         Dim sourceLock As Integer = If(lock, 0, 1)
-        Dim affected As Integer = Convert.ToInt32(SilaStoreRepository.Scalar(c, tx,
+        Dim affected As Integer = Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx,
             "DECLARE @n TABLE(QaidID bigint NOT NULL); " &
             "UPDATE dbo.TblQaidNo SET QaidDon=@t OUTPUT INSERTED.QaidID INTO @n " &
             "WHERE QaidID=@q AND ISNULL(Del,0)<>1 AND ISNULL(QaidDon,0)=@e; " &

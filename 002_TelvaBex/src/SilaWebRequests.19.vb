@@ -192,7 +192,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If Not ObjectExists(c, tx, "dbo.TblFinancialTxn") Then Throw New SilaWebRejection("WEB_KIND_NOT_AVAILABLE", "kind")
         ' Deleted documents (Del<>0) are excluded. QaidDon and HeaderHidden read 0 when the
         ' joined rows are missing.
-        Dim table = SilaStoreRepository.Table(c, tx, "SELECT f.*,ISNULL(n.QaidDon,0) AS QaidDon,ISNULL(t.HideTree,0) AS HeaderHidden FROM dbo.TblFinancialTxn f LEFT JOIN dbo.TblQaidNo n ON n.QaidID=f.QaidID LEFT JOIN dbo.TblTree t ON t.TreeID=f.HeaderTreeID WHERE f.DocumentType=@s AND f.FinancialTxnID=@d AND f.Del=0", "@s", sheetID, "@d", documentID)
+        Dim table = VelratoStoreRepository.Table(c, tx, "SELECT f.*,ISNULL(n.QaidDon,0) AS QaidDon,ISNULL(t.HideTree,0) AS HeaderHidden FROM dbo.TblFinancialTxn f LEFT JOIN dbo.TblQaidNo n ON n.QaidID=f.QaidID LEFT JOIN dbo.TblTree t ON t.TreeID=f.HeaderTreeID WHERE f.DocumentType=@s AND f.FinancialTxnID=@d AND f.Del=0", "@s", sheetID, "@d", documentID)
         If table.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
         Dim row = table.Rows(0)
         DemandBranchVisible(c, tx, user, row)
@@ -235,7 +235,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim oldPairs As New HashSet(Of String)(StringComparer.Ordinal)
         ' The project pairs already used by the stored entries are handed to line project
         ' resolution as knownPairs.
-        For Each project As DataRow In SilaStoreRepository.Table(c, tx, "SELECT DISTINCT ISNULL(ProjectID,0) P,ISNULL(ProjectItemID,0) I FROM dbo.TblQaid WHERE QaidID=@q", "@q", current.QaidID).Rows
+        For Each project As DataRow In VelratoStoreRepository.Table(c, tx, "SELECT DISTINCT ISNULL(ProjectID,0) P,ISNULL(ProjectItemID,0) I FROM dbo.TblQaid WHERE QaidID=@q", "@q", current.QaidID).Rows
             oldPairs.Add(PairKey(CLng(NumberOf(project, "P")), CLng(NumberOf(project, "I"))))
         Next
         Dim draft = PrepareFinancialTxn(c, tx, user, body, current.SheetID, DocDimsOf(current.Header), CLng(NumberOf(current.Header, "HeaderTreeCostID")), CInt(NumberOf(current.Header, "CurrID")), NumberOf(current.Header, "CurrSarf"), oldPairs)

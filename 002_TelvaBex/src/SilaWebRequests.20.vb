@@ -10,31 +10,31 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Sub RequireStore(c As SqlConnection, tx As SqlTransaction, store As Integer, field As String)
 
         ' A store of zero or less is rejected without a query.
-        If store <= 0 OrElse Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblStore WHERE StoreID=@s", "@s", store)) <> 1 Then Throw New SilaWebRejection("WEB_STORE_NOT_ALLOWED", field)
+        If store <= 0 OrElse Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblStore WHERE StoreID=@s", "@s", store)) <> 1 Then Throw New SilaWebRejection("WEB_STORE_NOT_ALLOWED", field)
     End Sub
 
     Private Shared Sub RequirePostableLeaf(c As SqlConnection, tx As SqlTransaction, account As Integer, field As String)
 
         ' The account must exist, must not be deleted or hidden, and must have no undeleted
         ' children.
-        If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblTree t WHERE t.TreeID=@a AND ISNULL(t.Del,0)=0 AND ISNULL(t.HideTree,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)=0)", "@a", account)) <> 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", field)
+        If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblTree t WHERE t.TreeID=@a AND ISNULL(t.Del,0)=0 AND ISNULL(t.HideTree,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)=0)", "@a", account)) <> 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", field)
     End Sub
 
     Private Shared Sub RequireStock(c As SqlConnection, tx As SqlTransaction, user As WebUser, sh As DataRow, draft As VelratoInvoiceEntryDraft, store As Integer, Optional review As List(Of SilaWebRejection) = Nothing)
 
         ' Any one of three switches skips the whole check: the sheet flag, the user permission, or
         ' a default-group settings row (ProgGroupNo 0 or null) with the flag set.
-        If NumberOf(sh, "SkipCheackItemMelsavel") <> 0D OrElse user.Can("inventory.skipitembalance.access") OrElse Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 AND ISNULL(SkipCheackItemMelsavel,0)<>0")) > 0 Then Return
+        If NumberOf(sh, "SkipCheackItemMelsavel") <> 0D OrElse user.Can("inventory.skipitembalance.access") OrElse Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 AND ISNULL(SkipCheackItemMelsavel,0)<>0")) > 0 Then Return
 
         ' A document may touch the same item/store from several lines. Check the
         ' combined movement against locked balance rows instead of line by line.
         For Each g In draft.Items.GroupBy(Function(l) New With {Key .Item = l.Itm, Key .Store = store})
 
-            If Convert.ToString(SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(ItemType,N'') FROM dbo.TblItem WHERE ItemID=@i", "@i", g.Key.Item)) = "1" Then Continue For
+            If Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(ItemType,N'') FROM dbo.TblItem WHERE ItemID=@i", "@i", g.Key.Item)) = "1" Then Continue For
             ' UPDLOCK with HOLDLOCK keeps the balance rows, or the empty range when none exist,
             ' locked until the transaction ends. Two documents cannot both pass against the same
             ' balance this way.
-            Dim melsavel = Convert.ToDecimal(SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(SUM(StoreMelsavel),0) FROM dbo.TblStoreItem WITH(UPDLOCK,HOLDLOCK) WHERE ItemID=@i AND StoreID=@s", "@i", g.Key.Item, "@s", g.Key.Store))
+            Dim melsavel = Convert.ToDecimal(VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(SUM(StoreMelsavel),0) FROM dbo.TblStoreItem WITH(UPDLOCK,HOLDLOCK) WHERE ItemID=@i AND StoreID=@s", "@i", g.Key.Item, "@s", g.Key.Store))
             Dim total = g.Sum(Function(l) l.Kmia)
             ' An equal balance passes. With a balance of 5, lines of 3 and 2 pass, but 3 and 3 are
             ' rejected.
@@ -168,7 +168,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Dim physical = Amount(o, "quantity", p & "quantity", True)
             ' The join requires the unit to belong to this item with a positive UnitKmia, and the
             ' item must not be deleted.
-            Dim item = SilaStoreRepository.Table(c, tx, "SELECT ISNULL(i.ItemType,N'') ItemType,ISNULL(i.ItemHasSlahia,0) HasExpiry FROM dbo.TblItem i JOIN dbo.TblUnity u ON u.ItemID=i.ItemID WHERE i.ItemID=@i AND u.UnitID=@u AND ISNULL(i.Del,0)=0 AND u.UnitKmia>0", "@i", itemId, "@u", unitId)
+            Dim item = VelratoStoreRepository.Table(c, tx, "SELECT ISNULL(i.ItemType,N'') ItemType,ISNULL(i.ItemHasSlahia,0) HasExpiry FROM dbo.TblItem i JOIN dbo.TblUnity u ON u.ItemID=i.ItemID WHERE i.ItemID=@i AND u.UnitID=@u AND ISNULL(i.Del,0)=0 AND u.UnitKmia>0", "@i", itemId, "@u", unitId)
             If item.Rows.Count <> 1 OrElse Convert.ToString(item.Rows(0)("ItemType")) = "1" Then Throw New SilaWebRejection("WEB_ITEM_OR_UNIT_UNAVAILABLE", p & "item_id")
             Dim hasExpiry = Convert.ToInt64(item.Rows(0)("HasExpiry")) <> 0
 
@@ -205,7 +205,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim session = Id(body, "session_id", "session_id", True), row = CountSession(c, tx, user, session)
         ' At least one undeleted line marked JardDone is required. Submitting only reports
         ' awaiting_approval and writes nothing here.
-        If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblItemJardMemoLine WHERE SessionID=@s AND ISNULL(Del,0)<>1 AND ISNULL(JardDone,0)=1", "@s", session)) = 0 Then Throw New SilaWebRejection("WEB_COUNT_EMPTY", "session_id")
+        If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblItemJardMemoLine WHERE SessionID=@s AND ISNULL(Del,0)<>1 AND ISNULL(JardDone,0)=1", "@s", session)) = 0 Then Throw New SilaWebRejection("WEB_COUNT_EMPTY", "session_id")
         Return New Outcome With {.SheetID = Convert.ToInt64(row("SheetID")), .DocumentID = session, .State = "awaiting_approval", .HistoryText = "إرسال مذكرة جرد للاعتماد من سيلا ويب", .HistoryDocumentID = 0L}
 
     End Function
@@ -213,7 +213,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Function CountSession(c As SqlConnection, tx As SqlTransaction, user As WebUser, sessionId As Integer) As DataRow
 
         ' A null status counts as Draft. Only Draft sessions pass, compared case-insensitively.
-        Dim row = SilaStoreRepository.Table(c, tx, "SELECT ISNULL(SheetID,0) SheetID,ISNULL(StoreID,0) StoreID,ISNULL(SessionStatus,N'Draft') SessionStatus FROM dbo.TblItemJardMemo WHERE JardSessionID=@s AND ISNULL(Del,0)<>1", "@s", sessionId)
+        Dim row = VelratoStoreRepository.Table(c, tx, "SELECT ISNULL(SheetID,0) SheetID,ISNULL(StoreID,0) StoreID,ISNULL(SessionStatus,N'Draft') SessionStatus FROM dbo.TblItemJardMemo WHERE JardSessionID=@s AND ISNULL(Del,0)<>1", "@s", sessionId)
         If row.Rows.Count <> 1 OrElse Not String.Equals(CStr(row.Rows(0)("SessionStatus")), "Draft", StringComparison.OrdinalIgnoreCase) Then Throw New SilaWebRejection("WEB_COUNT_SESSION_UNAVAILABLE", "session_id")
         Dim first = row.Rows(0)
         Dim sheetId = Convert.ToInt32(first("SheetID"))
@@ -232,15 +232,15 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Local system administrators may work through the desktop entity
         ' screen. Web tokens remain bound to their normal primary group.
         If desktopRequestActive AndAlso SilaOfflineActor.IsSilaAdministrator(user.UserNo) Then Return
-        If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblGroupAndSheet WHERE SheetID=@s AND GroupNo=@g", "@s", sheetId, "@g", user.GroupNo)) = 0 Then Throw New SilaWebRejection("WEB_SHEET_NOT_ALLOWED", "sheet_id")
+        If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblGroupAndSheet WHERE SheetID=@s AND GroupNo=@g", "@s", sheetId, "@g", user.GroupNo)) = 0 Then Throw New SilaWebRejection("WEB_SHEET_NOT_ALLOWED", "sheet_id")
 
     End Sub
 
     Private Shared Function WebUserProg(c As SqlConnection, tx As SqlTransaction, user As WebUser) As DataTable
 
         ' A group with no settings row of its own falls back to the first row of any group.
-        Dim prog = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=@g ORDER BY IDNumber", "@g", user.GroupNo)
-        If prog.Rows.Count = 0 Then prog = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) * FROM dbo.TblProgSetting ORDER BY IDNumber")
+        Dim prog = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=@g ORDER BY IDNumber", "@g", user.GroupNo)
+        If prog.Rows.Count = 0 Then prog = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) * FROM dbo.TblProgSetting ORDER BY IDNumber")
         If prog.Rows.Count > 0 Then InheritCompanyClassification(c, tx, prog.Rows(0), user)
         Return prog
 
@@ -251,7 +251,7 @@ Partial Public NotInheritable Class SilaWebRequests
         RequireDesktopCompany(connectionString)
         ' TOP(1) means a count other than 1 can only be zero, that is, no security row for this
         ' user.
-        Dim security = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) * FROM dbo.TblSecurity a JOIN dbo.TblUser b ON a.GroupNo=b.GroupNo WHERE b.UserNo=@u", "@u", user.UserNo)
+        Dim security = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) * FROM dbo.TblSecurity a JOIN dbo.TblUser b ON a.GroupNo=b.GroupNo WHERE b.UserNo=@u", "@u", user.UserNo)
         Dim admin = SilaOfflineActor.IsSilaAdministrator(user.UserNo)
         ' Administrators pass without a security row and then run with UserDr set to Nothing.
         If security.Rows.Count <> 1 AndAlso Not admin Then Throw New SilaWebRejection("WEB_USER_NOT_ENABLED", "")
@@ -327,10 +327,10 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Function CardRoot(c As SqlConnection, tx As SqlTransaction, kind As CardKind) As Integer
         ' Roots come from the first TblTreeStatic row by IDNumber. A missing row or a null column
         ' gives 0, which is rejected below.
-        Dim o = SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL([" & kind.RootColumn & "],0) FROM dbo.TblTreeStatic ORDER BY IDNumber")
+        Dim o = VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL([" & kind.RootColumn & "],0) FROM dbo.TblTreeStatic ORDER BY IDNumber")
         Dim rootId = If(o Is Nothing OrElse IsDBNull(o), 0, Convert.ToInt32(o, CultureInfo.InvariantCulture))
         ' The root must still exist and must not be deleted.
-        If rootId <= 0 OrElse Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblTree WHERE TreeID=@r AND ISNULL(Del,0)<>1", "@r", rootId)) <> 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_ROOT_MISSING", "account_kind")
+        If rootId <= 0 OrElse Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblTree WHERE TreeID=@r AND ISNULL(Del,0)<>1", "@r", rootId)) <> 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_ROOT_MISSING", "account_kind")
         Return rootId
     End Function
 
@@ -348,7 +348,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim sql As String = "WITH edges AS (" & CardParentRows(c, tx, ledger) & "), up AS(SELECT TreeID,ParentID,0 Depth FROM edges WHERE TreeID=@a AND ISNULL(Del,0)=0 UNION ALL SELECT p.TreeID,p.ParentID,u.Depth+1 FROM edges p JOIN up u ON p.TreeID=u.ParentID WHERE u.Depth<60 AND ISNULL(p.Del,0)=0) " & "SELECT r.Kind FROM (SELECT TOP(1) * FROM dbo.TblTreeStatic ORDER BY IDNumber) s CROSS APPLY(VALUES" & values & ") r(Kind,Root) WHERE ISNULL(r.Root,0)>0 AND EXISTS(SELECT 1 FROM up WHERE up.TreeID=r.Root AND (Depth>0 OR @self=1))"
         ' Card leaf means no undeleted child under the same parent edges used for the walk.
         If requireCardLeaf Then sql &= " AND NOT EXISTS(SELECT 1 FROM edges WHERE ParentID=@a AND ISNULL(Del,0)=0)"
-        Dim keys = SilaStoreRepository.Table(c, tx, sql, "@a", account, "@self", includeRoot).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Kind"))).ToList()
+        Dim keys = VelratoStoreRepository.Table(c, tx, sql, "@a", account, "@self", includeRoot).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Kind"))).ToList()
         ' Results follow the order of CardKinds, and each kind appears once.
         Return CardKinds.Where(Function(k) keys.Contains(k.Key)).ToList()
     End Function

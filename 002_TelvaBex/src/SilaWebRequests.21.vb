@@ -31,7 +31,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' The user's own group row is preferred over the company row (group 0); ties go to the
         ' lowest IDNumber. When GroupNo is 0, only company rows match and the first by IDNumber is
         ' used.
-        Dim prog As DataTable = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0) IN(@g,0) ORDER BY CASE WHEN ISNULL(ProgGroupNo,0)=@g AND @g<>0 THEN 0 ELSE 1 END,IDNumber", "@g", user.GroupNo)
+        Dim prog As DataTable = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0) IN(@g,0) ORDER BY CASE WHEN ISNULL(ProgGroupNo,0)=@g AND @g<>0 THEN 0 ELSE 1 END,IDNumber", "@g", user.GroupNo)
         If prog.Rows.Count = 0 Then Throw New InvalidOperationException("WEB_SETTINGS_MISSING")
         ' The returned row is changed in place, so callers see the inherited and restricted
         ' classification values.
@@ -44,7 +44,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Only a group-specific row inherits from the company row. The company row may be absent,
         ' in which case Nothing is passed.
         If NumberOf(selected, "ProgGroupNo") <> 0D Then
-            Using company As DataTable = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber")
+            Using company As DataTable = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) * FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber")
                 SilaDocumentClassification.ApplyCompanySetting(selected, If(company.Rows.Count > 0, company.Rows(0), Nothing))
             End Using
         End If
@@ -82,7 +82,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
     Private Shared Sub RequireRecordEdit(c As SqlConnection, tx As SqlTransaction, user As WebUser, field As String)
         ' Exactly one matching row is required: the user's group must have ChEditHaraka set.
-        If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblUser u JOIN dbo.TblSecurity g ON g.GroupNo=u.GroupNo WHERE u.UserNo=@u AND ISNULL(g.ChEditHaraka,0)<>0", "@u", user.UserNo)) <> 1 Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", field)
+        If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblUser u JOIN dbo.TblSecurity g ON g.GroupNo=u.GroupNo WHERE u.UserNo=@u AND ISNULL(g.ChEditHaraka,0)<>0", "@u", user.UserNo)) <> 1 Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", field)
     End Sub
 
     Private Shared Function Bool(j As JObject, name As String, field As String) As Boolean
@@ -98,7 +98,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' existence check, which lets an update clear the group.
         If Not isCustomer Then Throw New SilaWebRejection("WEB_CUSTOMER_GROUP_UNAVAILABLE", "customer_group_id")
         Demand(user, "accountcards.customergroups.access", "customer_group_id")
-        If groupId > 0 AndAlso Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblCustomerGroup WHERE CustomerGroupID=@g AND ISNULL(Del,0)<>1", "@g", groupId)) <> 1 Then Throw New SilaWebRejection("WEB_CUSTOMER_GROUP_UNAVAILABLE", "customer_group_id")
+        If groupId > 0 AndAlso Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblCustomerGroup WHERE CustomerGroupID=@g AND ISNULL(Del,0)<>1", "@g", groupId)) <> 1 Then Throw New SilaWebRejection("WEB_CUSTOMER_GROUP_UNAVAILABLE", "customer_group_id")
     End Sub
 
     Private Shared Function SaveAccountCard(c As SqlConnection, tx As SqlTransaction, user As WebUser, body As JObject, Optional request As DataRow = Nothing) As Outcome
@@ -151,7 +151,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' checked and must exist and not be deleted.
         If requestedCost > 0 AndAlso requestedCost <> cost Then
             Demand(user, "accounting.changecostcenter.access", "cost_center_id")
-            If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblTreeCost WHERE TreeCostID=@t AND ISNULL(Del,0)<>1", "@t", requestedCost)) <> 1 Then Throw New SilaWebRejection("WEB_COST_CENTER_UNAVAILABLE", "cost_center_id")
+            If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblTreeCost WHERE TreeCostID=@t AND ISNULL(Del,0)<>1", "@t", requestedCost)) <> 1 Then Throw New SilaWebRejection("WEB_COST_CENTER_UNAVAILABLE", "cost_center_id")
             cost = requestedCost
         End If
         Dim customerGroup As Integer = Id(body, "customer_group_id", "customer_group_id", False)
@@ -161,7 +161,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim registration As SilaAccountCreateResult = SilaAccountEntryService.SaveWebAccount(c, tx, New SilaWebAccountDraft With {.ParentTreeId = root, .AccountName = name, .MobileNo = Text(body, "mobile", 20, "mobile"), .CountryCode = Text(body, "country_code", 10, "country_code"), .Address = Text(body, "address", 500, "address"), .Note = Text(body, "note", 500, "note"), .CurrencyId = currencyId, .CostCenterId = cost, .NumberingMode = Convert.ToInt64(NumberOf(prog, "TreeType"))}, user.UserNo)
         If Not registration.Created Then
             ' Rows(0) assumes the returned TreeId still has a row.
-            Dim existing As DataRow = SilaStoreRepository.Table(c, tx, "SELECT ISNULL(t.HideTree,0) HideTree,CASE WHEN EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)<>1) THEN 1 ELSE 0 END HasChildren FROM dbo.TblTree t WHERE t.TreeID=@t", "@t", registration.TreeId).Rows(0)
+            Dim existing As DataRow = VelratoStoreRepository.Table(c, tx, "SELECT ISNULL(t.HideTree,0) HideTree,CASE WHEN EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)<>1) THEN 1 ELSE 0 END HasChildren FROM dbo.TblTree t WHERE t.TreeID=@t", "@t", registration.TreeId).Rows(0)
             ' An existing account with live children, or a hidden one, is reported as an error.
             ' Otherwise it is returned as "existing" only if the user may see its kind, and no
             ' group link is added.
@@ -171,7 +171,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Return New Outcome With {.SheetID = 0, .DocumentID = registration.TreeId, .DocumentNo = registration.TreeNum, .Posted = True, .ResultCode = "existing", .HistoryText = "طلب حساب موجود", .HistoryWasf = "الحساب [ " & registration.TreeNum & " - " & registration.TreeName & " ] موجود مسبقًا؛ لم يُنشأ من سيلا ويب"}
         End If
         ' Only newly created accounts get a group link here.
-        If customerGroup > 0 Then SilaStoreRepository.Exec(c, tx, "INSERT dbo.TblCustomerGroupTree(CustomerGroupID,TreeID) VALUES(@g,@t)", "@g", customerGroup, "@t", registration.TreeId)
+        If customerGroup > 0 Then VelratoStoreRepository.Exec(c, tx, "INSERT dbo.TblCustomerGroupTree(CustomerGroupID,TreeID) VALUES(@g,@t)", "@g", customerGroup, "@t", registration.TreeId)
         Return New Outcome With {.SheetID = 0, .DocumentID = registration.TreeId, .DocumentNo = registration.TreeNum, .Posted = True, .ResultCode = "created", .HistoryText = "إضافة حساب", .HistoryWasf = "إضافة الحساب [ " & registration.TreeNum & " - " & registration.TreeName & " ] من سيلا ويب"}
     End Function
 
@@ -181,7 +181,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' UPDLOCK with HOLDLOCK keeps this row locked until the transaction ends, so the
         ' edit-stamp check and the UPDATE below cannot be interleaved with another writer's change
         ' to the same account.
-        Dim info As DataTable = SilaStoreRepository.Table(c, tx, "SELECT t.TreeNum,t.TreeName,ISNULL(t.TreeParentID,0) ParentID,CASE WHEN EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)<>1) THEN 1 ELSE 0 END HasChildren FROM dbo.TblTree t WITH(UPDLOCK,HOLDLOCK) WHERE t.TreeID=@a AND ISNULL(t.Del,0)<>1 AND ISNULL(t.HideTree,0)=0", "@a", account)
+        Dim info As DataTable = VelratoStoreRepository.Table(c, tx, "SELECT t.TreeNum,t.TreeName,ISNULL(t.TreeParentID,0) ParentID,CASE WHEN EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)<>1) THEN 1 ELSE 0 END HasChildren FROM dbo.TblTree t WITH(UPDLOCK,HOLDLOCK) WHERE t.TreeID=@a AND ISNULL(t.Del,0)<>1 AND ISNULL(t.HideTree,0)=0", "@a", account)
         If info.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", "account_id")
         Dim chart As Boolean = user.Can(ChartPermission)
         ' Accounts with live children can be edited only by chart users.
@@ -193,7 +193,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim stamp As String = Text(body, "edit_stamp", 80, "edit_stamp")
         ' An empty stamp is always rejected. Otherwise it must match the current stamp, ignoring
         ' case, or the caller is told the record changed since it was read.
-        If stamp = "" OrElse Not String.Equals(stamp, Convert.ToString(SilaStoreRepository.Scalar(c, tx, "SELECT Stamp FROM sila_web.v1_core_account_stamp(@a)", "@a", account), CultureInfo.InvariantCulture), StringComparison.OrdinalIgnoreCase) Then Throw New SilaWebRejection("WEB_RECORD_CHANGED", "edit_stamp")
+        If stamp = "" OrElse Not String.Equals(stamp, Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT Stamp FROM sila_web.v1_core_account_stamp(@a)", "@a", account), CultureInfo.InvariantCulture), StringComparison.OrdinalIgnoreCase) Then Throw New SilaWebRejection("WEB_RECORD_CHANGED", "edit_stamp")
 
         ' Only fields present on the wire change; a column is cleared by an
         ' explicit empty string, never by omission.
@@ -205,7 +205,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If name = "" Then Throw New SilaWebRejection("WEB_ACCOUNT_NAME_REQUIRED", "name")
             ' The name must be unique among the parent's live children, compared against stored
             ' names with surrounding spaces trimmed.
-            If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblTree WHERE TreeParentID=@p AND TreeID<>@a AND ISNULL(Del,0)<>1 AND LTRIM(RTRIM(TreeName))=@n", "@p", info.Rows(0)("ParentID"), "@a", account, "@n", name)) > 0 Then Throw New SilaWebRejection("WEB_ACCOUNT_NAME_TAKEN", "name")
+            If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblTree WHERE TreeParentID=@p AND TreeID<>@a AND ISNULL(Del,0)<>1 AND LTRIM(RTRIM(TreeName))=@n", "@p", info.Rows(0)("ParentID"), "@a", account, "@n", name)) > 0 Then Throw New SilaWebRejection("WEB_ACCOUNT_NAME_TAKEN", "name")
             sets.Add("TreeName=@name")
             parameters.AddRange(New Object() {"@name", name})
         End If
@@ -225,7 +225,7 @@ Partial Public NotInheritable Class SilaWebRequests
             RequireCustomerGroup(c, tx, user, kinds.Any(Function(k) k.Key = "customer"), groupId)
             ' An account already linked to more than one group is refused, because the replace
             ' below would merge those links into one.
-            If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblCustomerGroupTree WITH(UPDLOCK,HOLDLOCK) WHERE TreeID=@a", "@a", account)) > 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_GROUP_MULTIPLE", "customer_group_id")
+            If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblCustomerGroupTree WITH(UPDLOCK,HOLDLOCK) WHERE TreeID=@a", "@a", account)) > 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_GROUP_MULTIPLE", "customer_group_id")
         End If
         ' This check runs before the audit columns are added, so audit columns alone never count
         ' as a change.
@@ -233,11 +233,11 @@ Partial Public NotInheritable Class SilaWebRequests
 
         sets.Add("EditUser=@u") : sets.Add("EditDate=@d") : sets.Add("EditTime=@tm")
         parameters.AddRange(New Object() {"@u", user.UserNo, "@d", Date.Today, "@tm", DateTime.Now.TimeOfDay})
-        SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblTree SET " & String.Join(",", sets.ToArray()) & " WHERE TreeID=@a", parameters.ToArray())
+        VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblTree SET " & String.Join(",", sets.ToArray()) & " WHERE TreeID=@a", parameters.ToArray())
         If groupChanged Then
             ' The group link is replaced by delete and insert; a groupId of 0 only deletes.
-            SilaStoreRepository.Exec(c, tx, "DELETE dbo.TblCustomerGroupTree WHERE TreeID=@a", "@a", account)
-            If groupId > 0 Then SilaStoreRepository.Exec(c, tx, "INSERT dbo.TblCustomerGroupTree(CustomerGroupID,TreeID) VALUES(@g,@a)", "@g", groupId, "@a", account)
+            VelratoStoreRepository.Exec(c, tx, "DELETE dbo.TblCustomerGroupTree WHERE TreeID=@a", "@a", account)
+            If groupId > 0 Then VelratoStoreRepository.Exec(c, tx, "INSERT dbo.TblCustomerGroupTree(CustomerGroupID,TreeID) VALUES(@g,@a)", "@g", groupId, "@a", account)
         End If
         Dim number As String = Convert.ToString(info.Rows(0)("TreeNum"), CultureInfo.InvariantCulture)
         Return New Outcome With {.SheetID = 0, .DocumentID = account, .DocumentNo = number, .Posted = True, .ResultCode = "updated", .HistoryText = "تعديل حساب", .HistoryWasf = "تعديل بيانات الحساب [ " & number & " - " & name & " ] من سيلا ويب"}
@@ -272,7 +272,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If Not seen.Add(value) Then Throw New SilaWebRejection("WEB_BARCODE_DUPLICATE", path)
         ' Matches against either column. The range lock makes a concurrent insert of the same
         ' barcode wait until this transaction ends.
-        If SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) BarcodeID FROM dbo.TblBarcode WITH(UPDLOCK,HOLDLOCK) WHERE ItemBarcode=@b OR Alhozma=@b", "@b", value) IsNot Nothing Then Throw New SilaWebRejection("WEB_BARCODE_TAKEN", path)
+        If VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) BarcodeID FROM dbo.TblBarcode WITH(UPDLOCK,HOLDLOCK) WHERE ItemBarcode=@b OR Alhozma=@b", "@b", value) IsNot Nothing Then Throw New SilaWebRejection("WEB_BARCODE_TAKEN", path)
         Return value
     End Function
 

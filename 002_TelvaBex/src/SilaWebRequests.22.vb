@@ -63,7 +63,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' This only fills an empty default barcode. It takes the lowest BarcodeID whose Alhozma is
         ' blank. If no such barcode row exists, the subquery yields NULL and the column is set to
         ' NULL.
-        SilaStoreRepository.Exec(c, tx,
+        VelratoStoreRepository.Exec(c, tx,
             "UPDATE dbo.TblItem SET DefultItemBarcode=(SELECT TOP(1) ItemBarcode FROM dbo.TblBarcode " &
             "WHERE ItemID=@id AND (Alhozma IS NULL OR Alhozma=N'') ORDER BY BarcodeID) " &
             "WHERE ItemID=@id AND ISNULL(DefultItemBarcode,N'')=N''", "@id", itemId)
@@ -165,7 +165,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 result0.Add("ids", existingItem.Item2)
                 ' The code is read separately because the match query does not select it. A null
                 ' code comes back as an empty string.
-                Dim existingCode As String = Convert.ToString(SilaStoreRepository.Scalar(c, tx,
+                Dim existingCode As String = Convert.ToString(VelratoStoreRepository.Scalar(c, tx,
                     "SELECT ISNULL(ItemCode,N'') FROM dbo.TblItem WHERE ItemID=@i", "@i", existingItem.Item1), CultureInfo.InvariantCulture)
                 Return New Outcome() With {
                     .SheetID = 0,
@@ -184,7 +184,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' On offline requests, a code that already exists in TblItem is cleared instead of
         ' rejected. replacedCode adds the code that was actually assigned to the history text.
         If offline IsNot Nothing AndAlso code <> "" AndAlso
-           SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) 1 FROM dbo.TblItem WHERE ItemCode=@k", "@k", code) IsNot Nothing Then
+           VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) 1 FROM dbo.TblItem WHERE ItemCode=@k", "@k", code) IsNot Nothing Then
             code = "" : replacedCode = True
         End If
         Dim request0 As New VelratoItemCreationRequest() With {.ItemName = name, .ItemCode = code}
@@ -242,7 +242,7 @@ Partial Public NotInheritable Class SilaWebRequests
     ' === This reads the default unit and requested unit map needed by the offline item reply id table.
     Private Shared Function ItemCardIds(c As SqlConnection, tx As SqlTransaction, itemId As Long,
                                         units As List(Of VelratoItemUnitRequest), unitLineIds As List(Of String)) As JObject
-        Dim unitsTable As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim unitsTable As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT UnitID,LTRIM(RTRIM(ISNULL(UnitName,N''))) UnitName,ISNULL(UnitDefult,0) UnitDefult " &
             "FROM dbo.TblUnity WHERE ItemID=@i ORDER BY UnitID", "@i", itemId)
         Dim defaultRows As List(Of DataRow) = unitsTable.Rows.Cast(Of DataRow)().Where(Function(r As DataRow) Convert.ToInt64(r("UnitDefult")) = 1L).ToList()
@@ -265,7 +265,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
         ' === This lists the persisted barcodes of the item for the offline reply.
         Dim barcodesArray As New JArray()
-        For Each barcodeRow As DataRow In SilaStoreRepository.Table(c, tx,
+        For Each barcodeRow As DataRow In VelratoStoreRepository.Table(c, tx,
             "SELECT ItemBarcode FROM dbo.TblBarcode WHERE ItemID=@i AND ISNULL(ItemBarcode,N'')<>N'' ORDER BY BarcodeID", "@i", itemId).Rows
             barcodesArray.Add(Convert.ToString(barcodeRow("ItemBarcode"), CultureInfo.InvariantCulture))
         Next
@@ -282,7 +282,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                                 unitLineIds As List(Of String)) As Tuple(Of Long, JObject)
         ' UPDLOCK with HOLDLOCK keeps the range locked until the transaction ends. A concurrent
         ' request for the same name waits, so it cannot also miss and create a duplicate.
-        Dim rows As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim rows As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT i.ItemID,ISNULL(i.HideItem,0) HideItem,ISNULL(i.ItemCategoryID,0) CategoryID " &
             "FROM dbo.TblItem i WITH(UPDLOCK,HOLDLOCK) WHERE ISNULL(i.Del,0)=0 AND LTRIM(RTRIM(i.ItemName))=@n" &
             SilaItemMasterQueryHelper.StandardItemFilter(user.ConnectionString, "i"), "@n", name)
@@ -294,7 +294,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Convert.ToInt32(r("CategoryID"), CultureInfo.InvariantCulture) = category).ToList()
         If matches.Count = 1 Then
             Dim itemId As Long = Convert.ToInt64(matches(0)("ItemID"))
-            Dim unitRows As DataTable = SilaStoreRepository.Table(c, tx,
+            Dim unitRows As DataTable = VelratoStoreRepository.Table(c, tx,
                 "SELECT UnitID,LTRIM(RTRIM(ISNULL(UnitName,N''))) UnitName,ISNULL(UnitDefult,0) UnitDefult " &
                 "FROM dbo.TblUnity WHERE ItemID=@i AND ISNULL(UnitKmia,0)>0 ORDER BY UnitID", "@i", itemId)
             Dim defaults As List(Of DataRow) = unitRows.Rows.Cast(Of DataRow)().Where(Function(r As DataRow) Convert.ToInt64(r("UnitDefult")) = 1L).ToList()
@@ -317,7 +317,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 Next
                 If compatible Then
                     Dim barcodesArray As New JArray()
-                    For Each barcodeRow As DataRow In SilaStoreRepository.Table(c, tx,
+                    For Each barcodeRow As DataRow In VelratoStoreRepository.Table(c, tx,
                         "SELECT ItemBarcode FROM dbo.TblBarcode WHERE ItemID=@i AND ISNULL(ItemBarcode,N'')<>N'' ORDER BY BarcodeID", "@i", itemId).Rows
                         barcodesArray.Add(Convert.ToString(barcodeRow("ItemBarcode"), CultureInfo.InvariantCulture))
                     Next

@@ -46,14 +46,14 @@ Partial Public NotInheritable Class SilaWebRequests
             catId = r.EntityID
             ' The service assigns the code, so it is read back for the result and the history
             ' text.
-            catNo = Convert.ToString(SilaStoreRepository.Scalar(c, tx,
+            catNo = Convert.ToString(VelratoStoreRepository.Scalar(c, tx,
                 "SELECT ISNULL(CategoryCode,N'') FROM dbo.TblItemCategory WHERE CategoryID=@i",
                 "@i", catId), System.Globalization.CultureInfo.InvariantCulture)
             resultCode = "created"
         ElseIf r.Status = SilaItemMasterSaveStatus.DuplicateName Then
             ' The name is taken. Reuse a straight active match; report a deleted or
             ' inactive match as taken.
-            Dim dt As DataTable = SilaStoreRepository.Table(c, tx,
+            Dim dt As DataTable = VelratoStoreRepository.Table(c, tx,
                 "SELECT TOP(1) CategoryID,ISNULL(CategoryCode,N'') CategoryCode," &
                 "CONVERT(int,ISNULL(Del,0)) Del,CONVERT(int,ISNULL(IsActive,0)) IsActive" &
                 " FROM dbo.TblItemCategory WITH(UPDLOCK,HOLDLOCK) WHERE CategoryName=@n" &
@@ -198,7 +198,7 @@ Partial Public NotInheritable Class SilaWebRequests
             RequireRecordEdit(c, tx, user, "project_id")
             pr.ProjectID = Id(body, "project_id", "project_id", True)
             ' The row lock is held through commit, and the service save below runs under it.
-            Dim exist As DataTable = SilaStoreRepository.Table(c, tx,
+            Dim exist As DataTable = VelratoStoreRepository.Table(c, tx,
                 "SELECT p.* FROM dbo.TblProject p WITH(UPDLOCK,HOLDLOCK) WHERE p.ProjectID=@p AND p.Del=0",
                 "@p", pr.ProjectID)
             If exist.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_PROJECT_UNAVAILABLE", "project_id")
@@ -212,7 +212,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' check and the save. An empty stamp is always rejected, and the comparison ignores
             ' case.
             If stamp = "" OrElse Not String.Equals(stamp, Convert.ToString(
-                SilaStoreRepository.Scalar(c, tx, "SELECT Stamp FROM sila_web.v1_core_project_stamp(@p)", "@p", pr.ProjectID),
+                VelratoStoreRepository.Scalar(c, tx, "SELECT Stamp FROM sila_web.v1_core_project_stamp(@p)", "@p", pr.ProjectID),
                 System.Globalization.CultureInfo.InvariantCulture), StringComparison.OrdinalIgnoreCase) Then
                 Throw New SilaWebRejection("WEB_RECORD_CHANGED", "edit_stamp")
             End If
@@ -327,7 +327,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Demand(user, "settings.security.access", "kind")
         If Not user.Dims.BranchesOn Then Throw New SilaWebRejection("WEB_BRANCHES_OFF", "kind")
         Dim uno As Integer = Id(body, "user_no", "user_no", True)
-        Dim dt As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim dt As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT ISNULL(BranchID,0) BranchID,UserName FROM dbo.TblUser WITH(UPDLOCK,HOLDLOCK) WHERE UserNo=@u", "@u", uno)
         ' An unknown user_no is rejected as an invalid id.
         If dt.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_ID_INVALID", "user_no")

@@ -124,7 +124,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' UPDLOCK,HOLDLOCK keep the branch row locked until the transaction ends. The stamp
             ' check and the save therefore see the same row. Deleted rows (Del<>0) count as
             ' unavailable.
-            Dim rows = SilaStoreRepository.Table(c, tx,
+            Dim rows = VelratoStoreRepository.Table(c, tx,
                 "SELECT b.* FROM dbo.TblBranch b WITH(UPDLOCK,HOLDLOCK) WHERE b.BranchID=@b AND b.Del=0",
                 "@b", record.BranchID)
             If rows.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_BRANCH_UNAVAILABLE", "branch_id")
@@ -132,7 +132,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Dim stamp = Text(body, "edit_stamp", 80, "edit_stamp")
             ' An empty stamp is always rejected. The comparison ignores case against the stamp the
             ' database function computes now.
-            If stamp = "" OrElse Not String.Equals(stamp, Convert.ToString(SilaStoreRepository.Scalar(c, tx,
+            If stamp = "" OrElse Not String.Equals(stamp, Convert.ToString(VelratoStoreRepository.Scalar(c, tx,
                 "SELECT Stamp FROM sila_web.v1_core_branch_stamp(@b)", "@b", record.BranchID),
                 Globalization.CultureInfo.InvariantCulture), StringComparison.OrdinalIgnoreCase) Then
                 Throw New SilaWebRejection("WEB_RECORD_CHANGED", "edit_stamp")
@@ -237,12 +237,12 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim itemId = Id(body, "item_id", "item_id", True)
         ' The row is locked, and deleted or hidden items count as unavailable. The standard-item
         ' filter is appended so only items this card handles are found.
-        Dim current = SilaStoreRepository.Table(c, tx,
+        Dim current = VelratoStoreRepository.Table(c, tx,
             "SELECT i.ItemName,i.ItemFilterGroupID,i.ItemFilterClassificationID FROM dbo.TblItem i WITH(UPDLOCK,HOLDLOCK) WHERE i.ItemID=@i AND ISNULL(i.Del,0)=0 AND ISNULL(i.HideItem,0)=0" & SilaItemMasterQueryHelper.StandardItemFilter(connectionString, "i"),
             "@i", itemId)
         If current.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_ITEM_UNAVAILABLE", "item_id")
         Dim stamp = Text(body, "edit_stamp", 80, "edit_stamp")
-        If stamp = "" OrElse Not String.Equals(stamp, Convert.ToString(SilaStoreRepository.Scalar(c, tx,
+        If stamp = "" OrElse Not String.Equals(stamp, Convert.ToString(VelratoStoreRepository.Scalar(c, tx,
             "SELECT Stamp FROM sila_web.v1_core_item_stamp(@i)", "@i", itemId), Globalization.CultureInfo.InvariantCulture), StringComparison.OrdinalIgnoreCase) Then
             Throw New SilaWebRejection("WEB_RECORD_CHANGED", "edit_stamp")
         End If
@@ -294,7 +294,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Unit names compare case-insensitively under the current culture, with surrounding spaces
         ' trimmed.
         Dim existing As New HashSet(Of String)(StringComparer.CurrentCultureIgnoreCase)
-        For Each unitRow As DataRow In SilaStoreRepository.Table(c, tx,
+        For Each unitRow As DataRow In VelratoStoreRepository.Table(c, tx,
             "SELECT UnitName,ISNULL(UnitDefult,0) UnitDefult FROM dbo.TblUnity WHERE ItemID=@i", "@i", itemId).Rows
             ' When the default unit is being renamed, its current name is left out. The new name
             ' may then repeat it but must differ from every other unit.
@@ -339,7 +339,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Return New Outcome With {
             .SheetID = 0,
             .DocumentID = itemId,
-            .DocumentNo = Convert.ToString(SilaStoreRepository.Scalar(c, tx,
+            .DocumentNo = Convert.ToString(VelratoStoreRepository.Scalar(c, tx,
                 "SELECT ItemCode FROM dbo.TblItem WHERE ItemID=@i", "@i", itemId),
                 Globalization.CultureInfo.InvariantCulture),
             .Posted = True,
@@ -352,7 +352,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
     Private Shared Sub RequireShiftSchema(c As SqlConnection, tx As SqlTransaction)
         ' The check query returns 0 when the schema is ready. Any other value rejects.
-        If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, ShiftSchemaCheckSql), Globalization.CultureInfo.InvariantCulture) <> 0 Then Throw New SilaWebRejection("WEB_SHIFT_SCHEMA_NOT_READY", "kind")
+        If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, ShiftSchemaCheckSql), Globalization.CultureInfo.InvariantCulture) <> 0 Then Throw New SilaWebRejection("WEB_SHIFT_SCHEMA_NOT_READY", "kind")
     End Sub
 
     ''' <summary>
@@ -368,7 +368,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Function CurrentShiftOf(c As SqlConnection, tx As SqlTransaction, userNo As Long) As Long
         ' Open memberships (Pri 0) win over shifts the user owns (Pri 1). Within each group the
         ' highest MemberID or ShiftID wins. With no row the result is 0.
-        Dim value = SilaStoreRepository.Scalar(c, tx,
+        Dim value = VelratoStoreRepository.Scalar(c, tx,
             "SELECT TOP(1) x.ShiftID FROM(" &
             "SELECT m.ShiftID,0 Pri,m.MemberID Ord FROM dbo.TblUserShiftMember m JOIN dbo.TblUserShift s ON m.ShiftID=s.ShiftID WHERE m.UserNo=@u AND ISNULL(m.MemberStatus,0)=0 AND ISNULL(s.ShiftStatus,0)=0 " &
             "UNION ALL SELECT s.ShiftID,1,s.ShiftID FROM dbo.TblUserShift s WHERE s.UserNo=@u AND ISNULL(s.ShiftStatus,0)=0" &
@@ -379,21 +379,21 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Function ShiftNoOf(c As SqlConnection, tx As SqlTransaction, shiftId As Long) As String
         ' A NULL or empty ShiftNo falls back to the ShiftID as text. With no matching row,
         ' Convert.ToString gives an empty string.
-        Return Convert.ToString(SilaStoreRepository.Scalar(c, tx,
+        Return Convert.ToString(VelratoStoreRepository.Scalar(c, tx,
             "SELECT ISNULL(NULLIF(ShiftNo,N''),CONVERT(nvarchar(50),ShiftID)) FROM dbo.TblUserShift WHERE ShiftID=@s", "@s", shiftId),
             Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Private Shared Function ShiftIsOpen(c As SqlConnection, tx As SqlTransaction, shiftId As Long) As Boolean
         ' A NULL status counts as open.
-        Return Convert.ToInt32(SilaStoreRepository.Scalar(c, tx,
+        Return Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx,
             "SELECT COUNT(*) FROM dbo.TblUserShift WHERE ShiftID=@s AND ISNULL(ShiftStatus,0)=0",
             "@s", shiftId), Globalization.CultureInfo.InvariantCulture) = 1
     End Function
 
     Private Shared Function UserCardBox(c As SqlConnection, tx As SqlTransaction, user As WebUser) As Integer
         ' A NULL box gives 0. With no user row, Scalar returns Nothing and the result is also 0.
-        Return Convert.ToInt32(SilaStoreRepository.Scalar(c, tx,
+        Return Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx,
             "SELECT ISNULL(CardKhazenaID,0) FROM dbo.TblUser WHERE UserNo=@u", "@u", user.UserNo), Globalization.CultureInfo.InvariantCulture)
     End Function
 
@@ -404,7 +404,7 @@ Partial Public NotInheritable Class SilaWebRequests
             c.Open()
             ' Keyed on RequestID, a repeated request inserts once. BaseShiftID records the highest
             ' ShiftID at that moment, or 0 for an empty table.
-            SilaStoreRepository.Exec(c, Nothing,
+            VelratoStoreRepository.Exec(c, Nothing,
                 "IF NOT EXISTS(SELECT 1 FROM sila_web.ShiftAction WHERE RequestID=@r) INSERT sila_web.ShiftAction(RequestID,UserNo,Kind,ShiftID,BaseShiftID) " &
                 "SELECT @r,@u,@k,@s,ISNULL(MAX(ShiftID),0) FROM dbo.TblUserShift",
                 "@r", requestId, "@u", userNo, "@k", kind, "@s", shiftId)
@@ -414,7 +414,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Sub FinishShiftAction(ByVal c As SqlConnection, ByVal tx As SqlTransaction, ByVal requestId As Guid, ByVal shiftId As Long)
         ' This runs in the request's transaction, so the action is marked done only if that
         ' transaction commits. If no row exists, nothing changes.
-        SilaStoreRepository.Exec(c, tx,
+        VelratoStoreRepository.Exec(c, tx,
             "UPDATE sila_web.ShiftAction SET State='done',ShiftID=@s,DoneUtc=SYSUTCDATETIME() WHERE RequestID=@r",
             "@s", shiftId, "@r", requestId)
     End Sub

@@ -4,7 +4,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
     Private Shared Function BeginShiftUserScope(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, connectionString As String, user As WebUser) As IDisposable
         RequireDesktopCompany(connectionString)
-        Dim sec As DataTable = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) * FROM dbo.TblSecurity a JOIN dbo.TblUser b ON a.GroupNo=b.GroupNo WHERE b.UserNo=@u",
+        Dim sec As DataTable = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) * FROM dbo.TblSecurity a JOIN dbo.TblUser b ON a.GroupNo=b.GroupNo WHERE b.UserNo=@u",
             "@u", user.UserNo)
         ' An administrator with no security row is admitted only while this thread has a batch
         ' approval or desktop request active.
@@ -124,7 +124,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Makes a retried open idempotent. An earlier attempt with the same RequestID is matched
         ' to this user's lowest open shift above the recorded BaseShiftID, and that shift is
         ' reused instead of opening a second one.
-        Dim mappedShiftRaw = SilaStoreRepository.Scalar(c, tx,
+        Dim mappedShiftRaw = VelratoStoreRepository.Scalar(c, tx,
             "SELECT TOP(1) s.ShiftID FROM sila_web.ShiftAction a JOIN dbo.TblUserShift s ON s.UserNo=a.UserNo AND s.ShiftID>a.BaseShiftID AND ISNULL(s.ShiftStatus,0)=0 WHERE a.RequestID=@r AND a.Kind='open' ORDER BY s.ShiftID",
             "@r", requestId)
         Dim shiftId As Long
@@ -187,7 +187,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If shiftId <= 0 Then Throw New SilaWebRejection("WEB_ID_REQUIRED", "shift_id")
         ' On a retry of the same close, the shift is already closed with EditUser set to this
         ' user. In that case success is returned without closing again.
-        If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx,
+        If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx,
             "SELECT COUNT(*) FROM sila_web.ShiftAction a JOIN dbo.TblUserShift s ON s.ShiftID=a.ShiftID WHERE a.RequestID=@r AND a.Kind='close' AND a.ShiftID=@s AND ISNULL(s.ShiftStatus,0)<>0 AND ISNULL(s.EditUser,0)=@u",
             "@r", requestId, "@s", shiftId, "@u", user.UserNo), Globalization.CultureInfo.InvariantCulture) > 0 Then
             FinishShiftAction(c, tx, requestId, shiftId)
@@ -229,13 +229,13 @@ Partial Public NotInheritable Class SilaWebRequests
                                                   .Note = Text(line, "note", 300, prefix & "note"),
                                                   .Field = prefix & "counted"})
         Next
-        Dim closeRows As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim closeRows As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT AccountType,TreeID,Delivered,PendingSettlements FROM sila_web.v1_core_shift_accounts(@s)", "@s", shiftId)
         ' A pending settlement blocks closing even when confirm_pending is true.
         If closeRows.Rows.Cast(Of DataRow).Any(Function(r) Convert.ToInt32(r("PendingSettlements"), Globalization.CultureInfo.InvariantCulture) > 0) Then
             Throw New SilaWebRejection("WEB_SHIFT_SETTLEMENT_PENDING", "shift_id")
         End If
-        Dim pendingDocuments As Integer = Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, ShiftPendingCountSql, "@s", shiftId), Globalization.CultureInfo.InvariantCulture)
+        Dim pendingDocuments As Integer = Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, ShiftPendingCountSql, "@s", shiftId), Globalization.CultureInfo.InvariantCulture)
         If pendingDocuments > 0 AndAlso Not confirmPending Then Throw New SilaWebRejection("WEB_SHIFT_PENDING_DOCUMENTS", "confirm_pending")
         Dim result As SilaShiftCloseResult = Nothing
         Using shiftScope As IDisposable = BeginShiftUserScope(c, tx, connectionString, user)
@@ -278,7 +278,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' this user, for example by an earlier attempt of this request. Otherwise it is
             ' rejected.
             Case SilaShiftCloseOutcome.AlreadyClosed
-                Dim closedByThisRequest As Integer = Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblUserShift WHERE ShiftID=@s AND ISNULL(ShiftStatus,0)<>0 AND ISNULL(EditUser,0)=@u", "@s", shiftId, "@u", user.UserNo), Globalization.CultureInfo.InvariantCulture)
+                Dim closedByThisRequest As Integer = Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblUserShift WHERE ShiftID=@s AND ISNULL(ShiftStatus,0)<>0 AND ISNULL(EditUser,0)=@u", "@s", shiftId, "@u", user.UserNo), Globalization.CultureInfo.InvariantCulture)
                 If closedByThisRequest = 0 Then Throw New SilaWebRejection("WEB_SHIFT_ALREADY_CLOSED", "shift_id")
             Case SilaShiftCloseOutcome.Unknown
                 Throw New SilaWebRejection("WEB_SHIFT_CLOSE_UNKNOWN", "shift_id")
@@ -348,7 +348,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' root of 0 never matches, and the depth cap keeps recursion under SQL Server's default
         ' limit of 100.
         Dim sql As String = "WITH up AS(SELECT TreeID,TreeParentID,0 Depth FROM dbo.TblTree WHERE TreeID=@a UNION ALL SELECT p.TreeID,p.TreeParentID,u.Depth+1 FROM dbo.TblTree p JOIN up u ON p.TreeID=u.TreeParentID WHERE u.Depth<60) SELECT COUNT(*) FROM dbo.TblTree t WHERE t.TreeID=@a AND ISNULL(t.Del,0)=0 AND ISNULL(t.HideTree,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)=0) AND EXISTS(SELECT 1 FROM up JOIN (SELECT TOP(1) ISNULL(TreeID_Khazena,0) CashRoot,ISNULL(TreeID_Bank,0) BankRoot FROM dbo.TblTreeStatic ORDER BY IDNumber) r ON (r.CashRoot>0 AND up.TreeID=r.CashRoot) OR (r.BankRoot>0 AND up.TreeID=r.BankRoot))"
-        If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, sql, "@a", account), Globalization.CultureInfo.InvariantCulture) <> 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", field)
+        If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, sql, "@a", account), Globalization.CultureInfo.InvariantCulture) <> 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", field)
     End Sub
 
     Private Shared Sub RequireSheetParent(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, sh As DataRow, firstColumn As String, secondColumn As String, account As Integer, field As String, canOverrideBookGroup As Boolean)
@@ -358,7 +358,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim firstParent As Decimal = NumberOf(sh, firstColumn)
         If firstParent = 0 Then Exit Sub
         Dim secondParent As Decimal = NumberOf(sh, secondColumn)
-        Dim accountParent As Decimal = Convert.ToDecimal(SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(TreeParentID,0) FROM dbo.TblTree WHERE TreeID=@a", "@a", account), Globalization.CultureInfo.InvariantCulture)
+        Dim accountParent As Decimal = Convert.ToDecimal(VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(TreeParentID,0) FROM dbo.TblTree WHERE TreeID=@a", "@a", account), Globalization.CultureInfo.InvariantCulture)
         If accountParent <> firstParent AndAlso accountParent <> secondParent Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", field)
     End Sub
 

@@ -68,7 +68,7 @@ Partial Public NotInheritable Class SilaWebRequests
             End If
             RequirePostableLeaf(c, tx, account, "account_id")
         End If
-        Dim t = SilaStoreRepository.Table(c, tx,
+        Dim t = VelratoStoreRepository.Table(c, tx,
             "SELECT TreeID,ISNULL(TreeNum,N'') TreeNum,ISNULL(TreeName,N'') TreeName," &
             "ISNULL(MobileNo,N'') MobileNo,ISNULL(ContCode,N'') ContCode FROM dbo.TblTree WHERE TreeID=@a", "@a", account)
         ' The account must match exactly one TblTree row.
@@ -123,7 +123,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 template = SilaWhatsAppReportSendWorkflow.BuildDefaultMessage("تقرير كشف حساب " & acc.TreeName, acc.TreeNum)
             End If
         End If
-        Dim company = Convert.ToString(SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(Titel,N'') FROM dbo.TblInfo"), CultureInfo.InvariantCulture)
+        Dim company = Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(Titel,N'') FROM dbo.TblInfo"), CultureInfo.InvariantCulture)
         ' G29 with the invariant culture drops trailing zeros and uses '.' without grouping. For
         ' example, 1250.50 becomes "1250.5".
         Dim final = template.Replace("{TreeName}", acc.TreeName).
@@ -210,7 +210,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' This uses its own connection without the caller's transaction, so the row stays even
             ' if that transaction rolls back. IF NOT EXISTS keeps the first row for a repeated
             ' RequestID.
-            SilaStoreRepository.Exec(c, Nothing,
+            VelratoStoreRepository.Exec(c, Nothing,
                 "IF NOT EXISTS(SELECT 1 FROM sila_web.MessageAction WHERE RequestID=@r) " &
                 "INSERT sila_web.MessageAction(RequestID,UserNo,Kind,Channel,AccountID,Recipient,MessageText,State) " &
                 "VALUES(@r,@u,@k,@ch,@a,@to,@t,'sending')", "@r", requestId, "@u", userNo, "@k", kind, "@ch", channel,
@@ -224,7 +224,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim code = If(errorCode, "")
         Dim text = If(errorText, "")
         Using c As New SqlClient.SqlConnection(connectionString) : c.Open()
-            SilaStoreRepository.Exec(c, Nothing,
+            VelratoStoreRepository.Exec(c, Nothing,
                 "UPDATE sila_web.MessageAction SET State=@s,OutboxId=@o,ErrorCode=@e,ErrorText=@x,DoneUtc=SYSUTCDATETIME() WHERE RequestID=@r",
                 "@s", state, "@o", If(outboxId > 0, CType(outboxId, Object), DBNull.Value),
                 "@e", If(code <> "", CType(code.Substring(0, Math.Min(150, code.Length)), Object), DBNull.Value),
@@ -243,7 +243,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Dim outboxId As Object = Nothing
             ' If the outbox table is missing or has no row for this request, Nothing is returned
             ' and the caller enqueues again with the stored recipient and text.
-            If ObjectExists(c, tx, "dbo.TblWhatsAppOutbox") Then outboxId = SilaStoreRepository.Scalar(c, tx, "SELECT OutboxId FROM dbo.TblWhatsAppOutbox WHERE RequestId=@r", "@r", requestId)
+            If ObjectExists(c, tx, "dbo.TblWhatsAppOutbox") Then outboxId = VelratoStoreRepository.Scalar(c, tx, "SELECT OutboxId FROM dbo.TblWhatsAppOutbox WHERE RequestId=@r", "@r", requestId)
             If outboxId Is Nothing OrElse IsDBNull(outboxId) Then Return Nothing
             FinishMessage(connectionString, requestId, "queued", Convert.ToInt64(outboxId, CultureInfo.InvariantCulture), "", "")
             Return MessageOutcome(acc, channel, isClaim, "queued", recipient)
@@ -272,7 +272,7 @@ Partial Public NotInheritable Class SilaWebRequests
         RequireChannel(c, tx, user, channel, connectionString)
         Dim document = LoadMessageDocument(c, tx, user, family, Id(body, "sheet_id", "sheet_id", True), Id(body, "document_id", "document_id", True))
         Dim acc = LoadDocumentAccount(c, tx, document.AccountID)
-        Dim prior = SilaStoreRepository.Table(c, tx, "SELECT * FROM sila_web.MessageAction WHERE RequestID=@r", "@r", requestId)
+        Dim prior = VelratoStoreRepository.Table(c, tx, "SELECT * FROM sila_web.MessageAction WHERE RequestID=@r", "@r", requestId)
         Dim recipient As String, message As String
         ' A row with this RequestID means the request is a retry. The quota is not checked again,
         ' and the recipient and text come from the stored row, not from the body.
@@ -310,7 +310,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim sql = If(family = LockFamilyInvoice,
             "SELECT " & classificationSelect & "s.SheetName,s.DocumentType FormType,ISNULL(d.DocumentNo,N'') DocumentNo,ISNULL(d.TreeID,0) AccountID,ISNULL(d.SaveUser,0) SaveUser,ISNULL(d.DocumentWait,0) DocumentWait,d.TreeID,d.TreeCostID FROM dbo.TblFatora d JOIN dbo.TblSheet s ON s.SheetID=d.DocumentType WHERE d.DocumentType=@s AND d.FatoraID=@d AND ISNULL(d.Del,0)<>1",
             "SELECT " & classificationSelect & "s.SheetName,s.DocumentType FormType,ISNULL(d.DocumentNo,N'') DocumentNo,CASE WHEN s.DocumentType IN(8,20) THEN ISNULL(d.TreeID_da,0) ELSE ISNULL(d.TreeID_ma,0) END AccountID,ISNULL(d.SaveUser,0) SaveUser,ISNULL(d.DocumentWait,0) DocumentWait,d.TreeID_ma,d.TreeID_da,d.TreeCostID_ma,d.TreeCostID_da FROM dbo.TblEsal d JOIN dbo.TblSheet s ON s.SheetID=d.DocumentType WHERE d.DocumentType=@s AND d.EsalID=@d AND ISNULL(d.Del,0)<>1")
-        Dim t = SilaStoreRepository.Table(c, tx, sql, "@s", sheetId, "@d", documentId)
+        Dim t = VelratoStoreRepository.Table(c, tx, sql, "@s", sheetId, "@d", documentId)
         If t.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
         Dim r = t.Rows(0) : DemandClassifiedLevel(user, r)
         Dim formType = CLng(NumberOf(r, "FormType"))

@@ -14,7 +14,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
     Private Shared Function LoadDocumentAccount(ByVal c As SqlConnection, ByVal tx As SqlTransaction,
                                                 ByVal account As Integer) As MessageAccount
-        Dim t = SilaStoreRepository.Table(c, tx,
+        Dim t = VelratoStoreRepository.Table(c, tx,
             "SELECT TreeID,ISNULL(TreeNum,N'') TreeNum,ISNULL(TreeName,N'') TreeName," &
             "ISNULL(MobileNo,N'') MobileNo,ISNULL(ContCode,N'') ContCode " &
             "FROM dbo.TblTree WHERE TreeID=@a", "@a", account)
@@ -62,7 +62,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' The update sits inside sp_executesql so it is compiled only when the SheetID column
             ' exists. On an older schema the batch does nothing instead of failing. It uses its
             ' own connection, so it does not join any caller transaction.
-            SilaStoreRepository.Exec(c, Nothing,
+            VelratoStoreRepository.Exec(c, Nothing,
                 "IF COL_LENGTH('sila_web.MessageAction','SheetID') IS NOT NULL " &
                 "EXEC sys.sp_executesql N'UPDATE sila_web.MessageAction SET SheetID=@s,DocumentID=@d WHERE RequestID=@r'," &
                 "N'@s bigint,@d bigint,@r uniqueidentifier',@s=@s,@d=@d,@r=@r",
@@ -146,7 +146,7 @@ Partial Public NotInheritable Class SilaWebRequests
                         ' ready, and it is written as NULL when ready.
                         If waReady Then waReason = Nothing
                     End If
-                    SilaStoreRepository.Exec(c, Nothing,
+                    VelratoStoreRepository.Exec(c, Nothing,
                         "UPDATE sila_web.MessagingStatus SET WhatsAppReady=@r,WhatsAppReason=@w," &
                         "CheckedUtc=SYSUTCDATETIME() WHERE Id=1",
                         "@r", waReady, "@w", If(waReason IsNot Nothing, CType(waReason, Object), DBNull.Value))
@@ -156,7 +156,7 @@ Partial Public NotInheritable Class SilaWebRequests
                         ' status leaves it queued for a later pass. Only queued rows younger than
                         ' 14 days are considered, so older ones stay queued. Error code and text
                         ' are cut to 150 and 300 characters.
-                        SilaStoreRepository.Exec(c, Nothing,
+                        VelratoStoreRepository.Exec(c, Nothing,
                             "UPDATE m SET State=CASE WHEN o.JobStatus=4 THEN 'sent' ELSE 'failed' END," &
                             "ErrorCode=CASE WHEN o.JobStatus=4 THEN NULL ELSE LEFT(ISNULL(o.DiagnosticCode,N'WA_FAILED'),150) END," &
                             "ErrorText=CASE WHEN o.JobStatus=4 THEN NULL ELSE LEFT(o.UserMessage,300) END," &
@@ -166,7 +166,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     End If
                     ' At most 500 year-old rows are removed per run, so a backlog drains over
                     ' several runs.
-                    SilaStoreRepository.Exec(c, Nothing,
+                    VelratoStoreRepository.Exec(c, Nothing,
                         "DELETE TOP(500) FROM sila_web.MessageAction WHERE CreatedUtc<DATEADD(day,-365,SYSUTCDATETIME())")
                 End Using
             End Using
@@ -182,14 +182,14 @@ Partial Public NotInheritable Class SilaWebRequests
             ByVal outcome As Outcome, ByVal kind As String)
         ' The history table name is used as it stands. When it does not exist, no history is
         ' written.
-        If IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID('dbo.TblUserHitory')")) Then Return
+        If IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID('dbo.TblUserHitory')")) Then Return
         ' Local time is stored as separate date and time-of-day columns.
         Dim at = DateTime.Now
         ' A negative HistoryDocumentID means unset and falls back to DocumentID. A missing number
         ' shows as "#57" for document 57.
         Dim action = If(outcome.HistoryText <> "", outcome.HistoryText, HistoryLabel(kind, outcome.Posted))
         Dim docNo = If(outcome.DocumentNo <> "", outcome.DocumentNo, "#" & outcome.DocumentID.ToString(CultureInfo.InvariantCulture))
-        SilaStoreRepository.Exec(c, tx,
+        VelratoStoreRepository.Exec(c, tx,
             "INSERT dbo.TblUserHitory(DocumentType,DocumentID,HarakaType,EventDate,EventTime,HarakaWasf," &
             "UserNo,ComputerName) VALUES(@t,@d,@h,@date,@time,@w,@u,N'SilaWeb')",
             "@t", outcome.SheetID,
@@ -220,7 +220,7 @@ Partial Public NotInheritable Class SilaWebRequests
             End If
             src = "sila_web.v1_desktop_admin_dimension_context(@s)" : desktopAdmin = True
         End If
-        Dim t = SilaStoreRepository.Table(c, tx,
+        Dim t = VelratoStoreRepository.Table(c, tx,
             "SELECT BranchesOn,CurrentBranchID,ISNULL(CurrentBranchName,N'') CurrentBranchName," &
             "MainBranchID,ProjectsOn,ProjectRequired FROM " & src, "@s", d.SessionID)
         ' Unless exactly one row comes back, only SessionID is set and the branch and project
@@ -240,7 +240,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' AllBranches row opens every branch.
             If d.BranchesOn AndAlso d.CurrentBranchID > 0 AndAlso
                ObjectExists(c, tx, "sila_web.v1_core_work_branches") Then
-                For Each b As DataRow In SilaStoreRepository.Table(c, tx,
+                For Each b As DataRow In VelratoStoreRepository.Table(c, tx,
                     "SELECT BranchID,AllBranches FROM sila_web.v1_core_work_branches(@s)", "@s", d.SessionID).Rows
                     If Convert.ToBoolean(b("AllBranches"), CultureInfo.InvariantCulture) Then
                         d.WorkAll = True
@@ -350,7 +350,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Function SheetBranchOf(ByVal c As SqlConnection, ByVal tx As SqlTransaction,
                                           ByVal sheetId As Long) As Long
         If sheetId <= 0 Then Return 0
-        Dim v = SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(BranchID,0) FROM dbo.TblSheet WHERE SheetID=@s", "@s", sheetId)
+        Dim v = VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(BranchID,0) FROM dbo.TblSheet WHERE SheetID=@s", "@s", sheetId)
         ' A missing sheet yields no value and maps to zero.
         If v Is Nothing OrElse IsDBNull(v) Then Return 0
         Return Convert.ToInt64(v, CultureInfo.InvariantCulture)
@@ -437,7 +437,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                         ByVal alerts As IEnumerable(Of VelratoProjectBudgetAlert))
         For Each a In alerts
             ' The threshold only ever rises, and alerts without a positive threshold are skipped.
-            If a IsNot Nothing AndAlso a.Threshold > 0 Then SilaStoreRepository.Exec(c, tx,
+            If a IsNot Nothing AndAlso a.Threshold > 0 Then VelratoStoreRepository.Exec(c, tx,
                "UPDATE dbo.TblProjectItem SET LastAlertThreshold=@t " &
                "WHERE ProjectItemID=@id AND LastAlertThreshold<@t",
                "@t", a.Threshold, "@id", a.ProjectItemID)

@@ -172,7 +172,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ElseIf h IsNot Nothing AndAlso h.Table.Columns.Contains("IsReEnterQema_ma") AndAlso Not IsDBNull(h("IsReEnterQema_ma")) Then
                 direct = NumberOf(h, "IsReEnterQema_ma") <> 0
             End If
-            Dim accounts = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(TreeID_CurrencyRebah,0) Rebah,ISNULL(TreeID_CurrencyKhasara,0) Khasara FROM dbo.TblTreeStatic ORDER BY IDNumber")
+            Dim accounts = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(TreeID_CurrencyRebah,0) Rebah,ISNULL(TreeID_CurrencyKhasara,0) Khasara FROM dbo.TblTreeStatic ORDER BY IDNumber")
             ' Sells need both profit and loss accounts set on the first TblTreeStatic row. Buys
             ' never read them.
             If accounts.Rows.Count = 0 OrElse NumberOf(accounts.Rows(0), "Rebah") = 0 OrElse NumberOf(accounts.Rows(0), "Khasara") = 0 Then Throw New SilaWebRejection("WEB_CURRENCY_SETUP", "kind")
@@ -201,7 +201,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim field = side.Name & ".account_id"
         ' Only a non-deleted leaf account matches, meaning one with no non-deleted children.
         ' Anything other than exactly one row is rejected.
-        Dim r = SilaStoreRepository.Table(c, tx, "SELECT ISNULL(t.TreeParentID,0) ParentID,ISNULL(t.HideTree,0) HideTree,ISNULL(t.TreeCurrID,0) TreeCurrID,ISNULL(t.TreeNum,N'')+N'-'+ISNULL(t.TreeName,N'') DisplayName FROM dbo.TblTree t WHERE t.TreeID=@a AND ISNULL(t.Del,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)=0)", "@a", side.Account)
+        Dim r = VelratoStoreRepository.Table(c, tx, "SELECT ISNULL(t.TreeParentID,0) ParentID,ISNULL(t.HideTree,0) HideTree,ISNULL(t.TreeCurrID,0) TreeCurrID,ISNULL(t.TreeNum,N'')+N'-'+ISNULL(t.TreeName,N'') DisplayName FROM dbo.TblTree t WHERE t.TreeID=@a AND ISNULL(t.Del,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)=0)", "@a", side.Account)
         If r.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", field)
         Dim a = r.Rows(0)
         ' Hidden accounts are rejected unless SeesHiddenAccounts allows them, with the same error
@@ -247,11 +247,11 @@ Partial Public NotInheritable Class SilaWebRequests
             side.CurrID = fallback
         End If
         side.IsBase = side.CurrID = baseCurr
-        Dim c2 = SilaStoreRepository.Table(c, tx, "SELECT ISNULL(CurrName,N'') CurrName,ISNULL(CurrSarf,0) CurrSarf,ISNULL(CurrCost,0) CurrCost FROM dbo.TblCurrency WHERE CurrID=@c AND ISNULL(Del,0)=0", "@c", side.CurrID)
+        Dim c2 = VelratoStoreRepository.Table(c, tx, "SELECT ISNULL(CurrName,N'') CurrName,ISNULL(CurrSarf,0) CurrSarf,ISNULL(CurrCost,0) CurrCost FROM dbo.TblCurrency WHERE CurrID=@c AND ISNULL(Del,0)=0", "@c", side.CurrID)
         ' A deleted currency is looked up again only when it is the one already saved on the
         ' edited document. New choices must be live currencies.
         If c2.Rows.Count <> 1 AndAlso h IsNot Nothing AndAlso saved > 0 AndAlso side.CurrID = saved Then
-            c2 = SilaStoreRepository.Table(c, tx, "SELECT ISNULL(CurrName,N'') CurrName,ISNULL(CurrSarf,0) CurrSarf,ISNULL(CurrCost,0) CurrCost FROM dbo.TblCurrency WHERE CurrID=@c", "@c", side.CurrID)
+            c2 = VelratoStoreRepository.Table(c, tx, "SELECT ISNULL(CurrName,N'') CurrName,ISNULL(CurrSarf,0) CurrSarf,ISNULL(CurrCost,0) CurrCost FROM dbo.TblCurrency WHERE CurrID=@c", "@c", side.CurrID)
         End If
         If c2.Rows.Count <> 1 Then
             ' A missing sent currency is reported as a mismatch. A missing default or saved
@@ -331,7 +331,7 @@ Partial Public NotInheritable Class SilaWebRequests
     End Function
 
     Private Shared Sub RequireCurrencyCustomer(c As SqlConnection, tx As SqlTransaction, user As WebUser, customer As Integer, h As DataRow)
-        Dim r = SilaStoreRepository.Table(c, tx, "WITH edges AS (" & CardParentRows(c, tx, False) & ") SELECT ISNULL(e.ParentID,0) ParentID,ISNULL(t.HideTree,0) HideTree,ISNULL((SELECT TOP(1) ISNULL(s.TreeID_Customer,0) FROM dbo.TblTreeStatic s ORDER BY s.IDNumber),0) Root, CASE WHEN EXISTS(SELECT 1 FROM edges k WHERE k.ParentID=t.TreeID AND ISNULL(k.Del,0)=0) THEN 0 ELSE 1 END CardLeaf FROM dbo.TblTree t JOIN edges e ON e.TreeID=t.TreeID WHERE t.TreeID=@a AND ISNULL(t.Del,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)=0)", "@a", customer)
+        Dim r = VelratoStoreRepository.Table(c, tx, "WITH edges AS (" & CardParentRows(c, tx, False) & ") SELECT ISNULL(e.ParentID,0) ParentID,ISNULL(t.HideTree,0) HideTree,ISNULL((SELECT TOP(1) ISNULL(s.TreeID_Customer,0) FROM dbo.TblTreeStatic s ORDER BY s.IDNumber),0) Root, CASE WHEN EXISTS(SELECT 1 FROM edges k WHERE k.ParentID=t.TreeID AND ISNULL(k.Del,0)=0) THEN 0 ELSE 1 END CardLeaf FROM dbo.TblTree t JOIN edges e ON e.TreeID=t.TreeID WHERE t.TreeID=@a AND ISNULL(t.Del,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)=0)", "@a", customer)
         If r.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", "customer_id")
         Dim a = r.Rows(0)
         If NumberOf(a, "HideTree") = 1 AndAlso Not SeesHiddenAccounts(user) Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", "customer_id")
@@ -359,7 +359,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim label = If(target.Title.Length > ImportMaxDocumentRows, target.Title.Substring(0, ImportMaxDocumentRows), target.Title)
         ' The limit of 20 files is written here and again in the response, so the two must change
         ' together.
-        Using command = SilaStoreRepository.Cmd(c, tx, "INSERT sila_web.ArchiveUploadToken(TokenHash,UserNo,DocumentType,DocumentID,SourceKey,Title,ExpiresUtc,MaxFiles) VALUES(@h,@u,@t,@d,@s,@title,@e,@m)", "@u", user.UserNo, "@t", target.ArchiveType, "@d", target.ArchiveID, "@s", target.SourceKey, "@title", label, "@m", 20)
+        Using command = VelratoStoreRepository.Cmd(c, tx, "INSERT sila_web.ArchiveUploadToken(TokenHash,UserNo,DocumentType,DocumentID,SourceKey,Title,ExpiresUtc,MaxFiles) VALUES(@h,@u,@t,@d,@s,@title,@e,@m)", "@u", user.UserNo, "@t", target.ArchiveType, "@d", target.ArchiveID, "@s", target.SourceKey, "@title", label, "@m", 20)
             ' Only Item2 goes into the TokenHash column, and only Item1 goes back in the response.
             command.Parameters.Add("@h", SqlDbType.Binary, 32).Value = token.Item2
             command.Parameters.Add("@e", SqlDbType.DateTime2).Value = expires

@@ -18,7 +18,7 @@ Partial Public Module SilaWebRequests
         If Not AttachmentTokenPattern.IsMatch(token) Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "token")
         Dim hash() As Byte = SilaArchivePhoneUpload.HashOf(token)
         Dim rows As DataTable
-        Using cmd = SilaStoreRepository.Cmd(c, tx,
+        Using cmd = VelratoStoreRepository.Cmd(c, tx,
             "SELECT UserNo,DocumentType,DocumentID,SourceKey FROM sila_web.ArchiveUploadToken WHERE TokenHash=@h")
             cmd.Parameters.Add("@h", SqlDbType.Binary, 32).Value = CObj(hash)
             rows = New DataTable()
@@ -40,7 +40,7 @@ Partial Public Module SilaWebRequests
         ' the first file this upload added. With no earlier files the mark is 0.
         Dim fileMark As Long = 0
         If record.Family = "crmactivity" Then
-            Dim maxMark As Object = SilaStoreRepository.Scalar(c, tx,
+            Dim maxMark As Object = VelratoStoreRepository.Scalar(c, tx,
                 "SELECT ISNULL(MAX(s.IDNumber),0) FROM dbo.TblScanner s " &
                 "WHERE s.DocumentType=@t AND s.DocumentID=@d AND ISNULL(s.Del,0)=0",
                 "@t", record.ArchiveType, "@d", record.ArchiveID)
@@ -52,7 +52,7 @@ Partial Public Module SilaWebRequests
         SilaArchivePhoneUpload.Close(user.ConnectionString, token)
         ' A visit photo is linked only when this upload produced at least one file.
         If record.Family = "crmactivity" AndAlso fileIDs.Count > 0 Then
-            Dim photoID As Object = SilaStoreRepository.Scalar(c, tx,
+            Dim photoID As Object = VelratoStoreRepository.Scalar(c, tx,
                 "SELECT TOP(1) s.IDNumber FROM dbo.TblScanner s " &
                 "WHERE s.DocumentType=@t AND s.DocumentID=@d AND ISNULL(s.Del,0)=0 AND s.IDNumber>@m " &
                 "ORDER BY s.IDNumber",
@@ -61,7 +61,7 @@ Partial Public Module SilaWebRequests
                 ' The IF guard makes this a no-op where the visit table or its PhotoFileID column
                 ' is absent. PhotoFileID IS NULL keeps a photo that is already set, so the first
                 ' upload wins.
-                SilaStoreRepository.Exec(c, tx,
+                VelratoStoreRepository.Exec(c, tx,
                     "IF OBJECT_ID(N'dbo.TblCrmVisit',N'U') IS NOT NULL AND COL_LENGTH(N'dbo.TblCrmVisit',N'PhotoFileID') IS NOT NULL " &
                     "UPDATE dbo.TblCrmVisit SET PhotoFileID=@f WHERE ActivityId=@a AND PhotoFileID IS NULL",
                     "@f", Convert.ToInt64(photoID, Globalization.CultureInfo.InvariantCulture), "@a", record.ArchiveID)
@@ -70,7 +70,7 @@ Partial Public Module SilaWebRequests
         Dim failed As Integer
         ' Failed uploads under the same token are counted and returned beside the ingested file
         ' IDs.
-        Using cmd2 = SilaStoreRepository.Cmd(c, tx, "SELECT COUNT(*) FROM sila_web.ArchiveUpload WHERE TokenHash=@h AND State='failed'")
+        Using cmd2 = VelratoStoreRepository.Cmd(c, tx, "SELECT COUNT(*) FROM sila_web.ArchiveUpload WHERE TokenHash=@h AND State='failed'")
             cmd2.Parameters.Add("@h", SqlDbType.Binary, 32).Value = CObj(hash)
             failed = Convert.ToInt32(cmd2.ExecuteScalar(), Globalization.CultureInfo.InvariantCulture)
         End Using
@@ -98,11 +98,11 @@ Partial Public Module SilaWebRequests
         If reason = "" Then Throw New SilaWebRejection("WEB_TEXT_INVALID", "reason")
         ' COL_LENGTH returns NULL when the column is missing. The query then selects a NULL
         ' placeholder, so row("MedicalServiceID") always exists.
-        Dim hasService As Boolean = Not IsDBNull(SilaStoreRepository.Scalar(c, tx,
+        Dim hasService As Boolean = Not IsDBNull(VelratoStoreRepository.Scalar(c, tx,
             "SELECT COL_LENGTH('dbo.TblScanner','MedicalServiceID')"))
         ' UPDLOCK with HOLDLOCK keeps the file row locked until the transaction ends. Nothing can
         ' change it between this read and the soft-delete below.
-        Dim rows As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim rows As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT s.IDNumber,s.DocumentType,s.DocumentID,s.FileName" &
             If(hasService, ",s.MedicalServiceID", ",CAST(NULL AS uniqueidentifier) MedicalServiceID") &
             " FROM dbo.TblScanner s WITH(UPDLOCK,HOLDLOCK) WHERE s.IDNumber=@f AND ISNULL(s.Del,0)=0",
@@ -124,7 +124,7 @@ Partial Public Module SilaWebRequests
         SilaArchiveCenterSchema.DeleteDerived(c, tx, 0, record.ArchiveID, record.ArchiveType, fileID)
         ' The WHERE repeats the document, kind and live-row conditions. Any result other than
         ' exactly one updated row is rejected as changed.
-        Using cmd = SilaStoreRepository.Cmd(c, tx,
+        Using cmd = VelratoStoreRepository.Cmd(c, tx,
             "UPDATE dbo.TblScanner SET Del=1,DelNote=@reason,DeleteUser=@user,DeleteDate=CAST(GETDATE() AS date)," &
             "DeleteTime=CAST(GETDATE() AS time) " &
             "WHERE IDNumber=@f AND DocumentID=@doc AND DocumentType=@kind AND ISNULL(Del,0)=0",
@@ -197,7 +197,7 @@ Partial Public Module SilaWebRequests
             End If
             record = LoadAttachmentRecord(c, tx, user, "party", 0, CInt(archiveId))
         Else
-            Dim sheetType As Object = SilaStoreRepository.Scalar(c, tx,
+            Dim sheetType As Object = VelratoStoreRepository.Scalar(c, tx,
                 "SELECT DocumentType FROM dbo.TblSheet WHERE SheetID=@s", "@s", archiveType)
             If sheetType Is Nothing OrElse IsDBNull(sheetType) Then
                 Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "file_id")
@@ -206,7 +206,7 @@ Partial Public Module SilaWebRequests
             ' Sheet kind 11 is the journal family, matching the join in LoadAttachmentRecord. Here
             ' archiveId holds a QaidID, so the journal's DocumentID is looked up first.
             If kind = 11 Then
-                Dim qaidDoc As Object = SilaStoreRepository.Scalar(c, tx,
+                Dim qaidDoc As Object = VelratoStoreRepository.Scalar(c, tx,
                     "SELECT TOP(1) DocumentID FROM dbo.TblQaidNo WHERE QaidID=@q AND DocumentType=@s",
                     "@q", archiveId, "@s", archiveType)
                 If qaidDoc Is Nothing OrElse IsDBNull(qaidDoc) Then
@@ -247,7 +247,7 @@ Partial Public Module SilaWebRequests
         End If
         If family = "party" Then
             If Not user.Can("accountcards.party.access") Then Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
-            Dim partyRows As DataTable = SilaStoreRepository.Table(c, tx,
+            Dim partyRows As DataTable = VelratoStoreRepository.Table(c, tx,
                 "SELECT ISNULL(PartyName,N'') PartyName FROM dbo.TblParty WHERE PartyID=@d AND ISNULL(Del,0)=0",
                 "@d", documentId)
             If partyRows.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
@@ -258,7 +258,7 @@ Partial Public Module SilaWebRequests
             Return record
         End If
         If family = "account" Then
-            Dim accountRows As DataTable = SilaStoreRepository.Table(c, tx,
+            Dim accountRows As DataTable = VelratoStoreRepository.Table(c, tx,
                 "SELECT ISNULL(TreeNum,N'') TreeNum,ISNULL(TreeName,N'') TreeName " &
                 "FROM dbo.TblTree WHERE TreeID=@a AND ISNULL(Del,0)<>1 AND ISNULL(HideTree,0)=0", "@a", documentId)
             If accountRows.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
@@ -276,7 +276,7 @@ Partial Public Module SilaWebRequests
         End If
         If family = AttachmentItemSource Then
             If Not user.Can("inventory.item.access") Then Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
-            Dim itemRows As DataTable = SilaStoreRepository.Table(c, tx,
+            Dim itemRows As DataTable = VelratoStoreRepository.Table(c, tx,
                 "SELECT ISNULL(i.ItemName,N'') ItemName FROM dbo.TblItem i " &
                 "WHERE i.ItemID=@i AND ISNULL(i.Del,0)=0 AND ISNULL(i.HideItem,0)=0" &
                 SilaItemMasterQueryHelper.StandardItemFilter(user.ConnectionString, "i"), "@i", documentId)
@@ -353,7 +353,7 @@ Partial Public Module SilaWebRequests
 
     Private Function AttachmentHeader(c As SqlConnection, tx As SqlTransaction, sql As String,
                                       sheetId As Integer, documentId As Integer) As DataRow
-        Dim table As DataTable = SilaStoreRepository.Table(c, tx, sql, "@d", documentId, "@s", sheetId)
+        Dim table As DataTable = VelratoStoreRepository.Table(c, tx, sql, "@d", documentId, "@s", sheetId)
         ' Zero or several matching headers both count as not found.
         If table.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
         Return table.Rows(0)

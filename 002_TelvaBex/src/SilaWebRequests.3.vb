@@ -37,7 +37,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim kind As Integer
         Dim permission As String
         If lockFamily = LockFamilyInvoice Then
-            Dim invoices As DataTable = SilaStoreRepository.Table(c, tx,
+            Dim invoices As DataTable = VelratoStoreRepository.Table(c, tx,
                 "SELECT f.*,s.DocumentType AS FormType FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType WHERE f.FatoraID=@d AND f.DocumentType=@s",
                 "@d", documentID, "@s", sheetID)
             ' Exactly one row is required. A row marked Del = 1 is treated as missing.
@@ -53,7 +53,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 Throw New SilaWebRejection("WEB_KIND_NOT_AVAILABLE", "document_id")
             permission = SilaPermissionCatalog.DocumentPermissionKey(kind, "access")
         ElseIf lockFamily = LockFamilyReceipt Then
-            Dim receipts As DataTable = SilaStoreRepository.Table(c, tx,
+            Dim receipts As DataTable = VelratoStoreRepository.Table(c, tx,
                 "SELECT e.*,s.DocumentType AS FormType FROM dbo.TblEsal e JOIN dbo.TblSheet s ON s.SheetID=e.DocumentType WHERE e.EsalID=@d AND e.DocumentType=@s",
                 "@d", documentID, "@s", sheetID)
             If receipts.Rows.Count <> 1 OrElse NumberOf(receipts.Rows(0), "Del") = 1D _
@@ -68,7 +68,7 @@ Partial Public NotInheritable Class SilaWebRequests
             DemandReceiptVisible(c, tx, user, row2, kind)
             permission = SilaPermissionCatalog.ReceiptPermissionKey(kind, "access")
         ElseIf lockFamily = "journal" Then
-            Dim journals As DataTable = SilaStoreRepository.Table(c, tx,
+            Dim journals As DataTable = VelratoStoreRepository.Table(c, tx,
                 "SELECT n.*,s.DocumentType AS FormType FROM dbo.TblQaidNo n JOIN dbo.TblSheet s ON s.SheetID=n.DocumentType WHERE n.DocumentType=@s AND n.DocumentID=@d AND ISNULL(n.Del,0)<>1",
                 "@s", sheetID, "@d", documentID)
             If journals.Rows.Count = 0 Then _
@@ -91,7 +91,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' rather than causing a SQL error.
             If Not ObjectExists(c, tx, "dbo.TblFinancialTxn") _
                 Then Throw New SilaWebRejection("WEB_KIND_NOT_AVAILABLE", "kind")
-            Dim financial As DataTable = SilaStoreRepository.Table(c, tx,
+            Dim financial As DataTable = VelratoStoreRepository.Table(c, tx,
                 "SELECT f.*,ISNULL(t.HideTree,0) AS HeaderHidden FROM dbo.TblFinancialTxn f LEFT JOIN dbo.TblTree t ON t.TreeID=f.HeaderTreeID WHERE f.DocumentType=@s AND f.FinancialTxnID=@d AND f.Del=0",
                 "@s", sheetID, "@d", documentID)
             If financial.Rows.Count <> 1 Then _
@@ -372,7 +372,7 @@ Partial Public NotInheritable Class SilaWebRequests
                             Dim claimVisible As Boolean = False
                             Dim claimRows As DataTable =
                                 If(desktopDevice Is Nothing,
-                                   SilaStoreRepository.Table(c, t,
+                                   VelratoStoreRepository.Table(c, t,
                                        If(manufacturingNext,
                                           NextRequestSql.Replace(
                                               "WITH(UPDLOCK,READPAST)",
@@ -401,12 +401,12 @@ Partial Public NotInheritable Class SilaWebRequests
                                 ' This changes the isolation level of the open transaction for the
                                 ' statements that follow. The setting stays on the connection
                                 ' after commit, which is why the Finally block resets it.
-                                SilaStoreRepository.Exec(c, t,
+                                VelratoStoreRepository.Exec(c, t,
                                     "SET TRANSACTION ISOLATION LEVEL SERIALIZABLE")
                                 serializable = True
                             End If
                             Dim warmSettings As DataTable =
-                                SilaStoreRepository.Table(c, t,
+                                VelratoStoreRepository.Table(c, t,
                                                           SettingsSqlFor(c, t, rr))
                             Dim settingsRows As DataRowCollection =
                                 warmSettings.Rows
@@ -418,7 +418,7 @@ Partial Public NotInheritable Class SilaWebRequests
                             End If
                             Dim processed As Outcome =
                             Execute(c, t, rr, settingsRows(0), connectionString)
-                            SilaStoreRepository.Exec(c, t,
+                            VelratoStoreRepository.Exec(c, t,
                     "UPDATE sila_web.Request SET State=@st,ErrorCode=NULL,ErrorField=NULL,SheetID=@s,DocumentID=@d,DocumentNo=@n,QaidID=@q,Attempts=Attempts+1,ProcessedUtc=SYSUTCDATETIME() WHERE RequestID=@id",
                     "@st", If(processed.State <> "", processed.State,
                               If(processed.Posted, "done", "awaiting_approval")), "@s", processed.SheetID, "@d",
@@ -428,7 +428,7 @@ Partial Public NotInheritable Class SilaWebRequests
                             ' Only when there is no ResultJson. Otherwise ResultCode is written
                             ' together with it below.
                             If processed.ResultCode <> "" AndAlso processed.ResultJson = "" Then
-                                SilaStoreRepository.Exec(c, t,
+                                VelratoStoreRepository.Exec(c, t,
                                     "UPDATE sila_web.Request SET ResultCode=@r WHERE RequestID=@id",
                                     "@r", processed.ResultCode, "@id", requestID)
                             End If
@@ -436,7 +436,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                 ' The COL_LENGTH guard and sp_executesql defer name resolution, so
                                 ' this batch still compiles on databases without a ResultJson
                                 ' column. There the update is simply skipped.
-                                SilaStoreRepository.Exec(c, t,
+                                VelratoStoreRepository.Exec(c, t,
                                     "IF COL_LENGTH(N'sila_web.Request',N'ResultJson') IS NOT NULL " &
                                     "EXEC sys.sp_executesql N'UPDATE sila_web.Request " &
                                     "SET ResultCode=@r,ResultJson=@j WHERE RequestID=@id'," &
@@ -477,7 +477,7 @@ Partial Public NotInheritable Class SilaWebRequests
                         ' Return the pooled connection to the default isolation level.
                         If serializable Then
                             Try
-                                SilaStoreRepository.Exec(c, Nothing,
+                                VelratoStoreRepository.Exec(c, Nothing,
                                     "SET TRANSACTION ISOLATION LEVEL READ COMMITTED")
                             Catch resetEx As Exception
                                 ' If the reset fails, clearing the pool keeps a connection still

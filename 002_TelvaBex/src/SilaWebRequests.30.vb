@@ -216,17 +216,17 @@ Partial Public NotInheritable Class SilaWebRequests
         ' TreeID, PartyID and CashID all label from TblTree, so one query covers all three.
         Dim accountIds = rows.SelectMany(Function(r) New Long() {r.GetResolvedId("TreeID"), r.GetResolvedId("PartyID"), r.GetResolvedId("CashID")}).Where(Function(v) v > 0L).Distinct().ToList()
         If itemIds.Count > 0 Then
-            For Each item As DataRow In SilaStoreRepository.Table(c, tx, "SELECT ItemID,ISNULL(ItemName,N'') ItemName FROM dbo.TblItem WHERE ItemID IN(" & ImportIdList(itemIds) & ")", New Object(-1) {}).Rows
+            For Each item As DataRow In VelratoStoreRepository.Table(c, tx, "SELECT ItemID,ISNULL(ItemName,N'') ItemName FROM dbo.TblItem WHERE ItemID IN(" & ImportIdList(itemIds) & ")", New Object(-1) {}).Rows
                 result.Items(Convert.ToInt64(item("ItemID"), CultureInfo.InvariantCulture)) = Convert.ToString(item("ItemName"), CultureInfo.InvariantCulture).Trim()
             Next
         End If
         If unitIds.Count > 0 Then
-            For Each item As DataRow In SilaStoreRepository.Table(c, tx, "SELECT UnitID,ISNULL(UnitName,N'') UnitName FROM dbo.TblUnity WHERE UnitID IN(" & ImportIdList(unitIds) & ")", New Object(-1) {}).Rows
+            For Each item As DataRow In VelratoStoreRepository.Table(c, tx, "SELECT UnitID,ISNULL(UnitName,N'') UnitName FROM dbo.TblUnity WHERE UnitID IN(" & ImportIdList(unitIds) & ")", New Object(-1) {}).Rows
                 result.Units(Convert.ToInt64(item("UnitID"), CultureInfo.InvariantCulture)) = Convert.ToString(item("UnitName"), CultureInfo.InvariantCulture).Trim()
             Next
         End If
         If accountIds.Count > 0 Then
-            For Each account As DataRow In SilaStoreRepository.Table(c, tx, "SELECT TreeID,ISNULL(TreeNum,N'') TreeNum,ISNULL(TreeName,N'') TreeName FROM dbo.TblTree WHERE TreeID IN(" & ImportIdList(accountIds) & ")", New Object(-1) {}).Rows
+            For Each account As DataRow In VelratoStoreRepository.Table(c, tx, "SELECT TreeID,ISNULL(TreeNum,N'') TreeNum,ISNULL(TreeName,N'') TreeName FROM dbo.TblTree WHERE TreeID IN(" & ImportIdList(accountIds) & ")", New Object(-1) {}).Rows
                 ' Stray spaces and dashes are trimmed, so number "101" with an empty name gives
                 ' "101", and both empty gives "".
                 Dim label = (Convert.ToString(account("TreeNum"), CultureInfo.InvariantCulture).Trim() & " - " & Convert.ToString(account("TreeName"), CultureInfo.InvariantCulture).Trim()).Trim(" "c, "-"c)

@@ -118,7 +118,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                               Optional targetKind As Integer = 0) As DocTarget
         Dim sheetId = Id(body, "sheet_id", "sheet_id", True)
         Dim documentId = Id(body, "document_id", "document_id", True)
-        Dim rows = SilaStoreRepository.Table(c, tx,
+        Dim rows = VelratoStoreRepository.Table(c, tx,
             "SELECT TOP(1) f.*,s.DocumentType AS FormType " &
             "FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType " &
             "WHERE f.FatoraID=@d AND f.DocumentType=@s AND ISNULL(f.Del,0)<>1 " &

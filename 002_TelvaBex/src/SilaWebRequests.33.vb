@@ -299,7 +299,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 ' The held outcome carries NoSideEffects, so OrderWorkflowAfterCommand returns at
                 ' once for it and the awaiting flag set here stays in place.
                 SilaPurchaseMatchService.SetAwaiting(c, tx, doc.Value.DocType, doc.Value.FatoraID, True, user.UserNo, reason & " (سيلا ويب)")
-                Dim documentNo As String = Convert.ToString(SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(CONVERT(nvarchar(50),DocumentNo),N'') FROM dbo.TblFatora WHERE DocumentType=@s AND FatoraID=@d ORDER BY IDNumber", "@s", CObj(doc.Value.DocType), "@d", CObj(doc.Value.FatoraID)), Globalization.CultureInfo.InvariantCulture)
+                Dim documentNo As String = Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(CONVERT(nvarchar(50),DocumentNo),N'') FROM dbo.TblFatora WHERE DocumentType=@s AND FatoraID=@d ORDER BY IDNumber", "@s", CObj(doc.Value.DocType), "@d", CObj(doc.Value.FatoraID)), Globalization.CultureInfo.InvariantCulture)
                 Return New Outcome() With {.SheetID = doc.Value.DocType,
                   .DocumentID = doc.Value.FatoraID, .DocumentNo = documentNo,
                   .Posted = False, .State = "done", .NoSideEffects = True,

@@ -115,7 +115,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Using tx = c.BeginTransaction(IsolationLevel.Serializable)
                 ' Matches only a non-deleted account with no non-deleted children, so a parent
                 ' account yields no row and is rejected.
-                Dim pathRows = SilaStoreRepository.Table(c, tx,
+                Dim pathRows = VelratoStoreRepository.Table(c, tx,
                     "SELECT t.TreeLevel,(SELECT TOP(1) TreeID_Customer FROM dbo.TblTreeStatic WITH(HOLDLOCK) ORDER BY IDNumber) CustomerRoot FROM dbo.TblTree t WITH(HOLDLOCK) WHERE t.TreeID=@tree AND ISNULL(t.Del,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree ch WHERE ch.TreeParentID=t.TreeID AND ISNULL(ch.Del,0)=0)",
                     "@tree", account.TreeID)
                 If pathRows.Rows.Count <> 1 OrElse IsDBNull(pathRows.Rows(0)("TreeLevel")) OrElse
@@ -158,7 +158,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim captured As FinancialMessageCapture
         Using c As New SqlClient.SqlConnection(cs)
             c.Open()
-            Dim rows = SilaStoreRepository.Table(c, Nothing,
+            Dim rows = VelratoStoreRepository.Table(c, Nothing,
                 "SELECT * FROM sila_web.FinancialMessageSnapshot WHERE RequestID=@r AND UserNo=@u AND SessionID=@s AND AccountID=@a AND Channel=@ch AND Kind=@k",
                 "@r", requestID, "@u", user.UserNo, "@s", user.Dims.SessionID, "@a", account.TreeID, "@ch", channel,
                 "@k",
@@ -198,7 +198,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 ' The existence check runs under UPDLOCK and HOLDLOCK inside a serializable
                 ' transaction. A second save with the same RequestID therefore throws 51411
                 ' WEB_REQUEST_CONFLICT instead of adding a second snapshot.
-                SilaStoreRepository.Exec(c, tx,
+                VelratoStoreRepository.Exec(c, tx,
                     "IF EXISTS(SELECT 1 FROM sila_web.FinancialMessageSnapshot WITH(UPDLOCK,HOLDLOCK) WHERE RequestID=@r) THROW 51411,'WEB_REQUEST_CONFLICT',1; INSERT sila_web.FinancialMessageSnapshot(RequestID,UserNo,SessionID,AccountID,Channel,Kind,Recipient,MessageText,AmountText,Pdf,FileName,AuthorityJson) VALUES(@r,@u,@s,@a,@ch,@k,@to,@text,@amount,@pdf,@file,@authority)",
                     "@r", requestID, "@u", user.UserNo, "@s", user.Dims.SessionID, "@a", account.TreeID, "@ch", channel,
                     "@k", kind, "@to",
@@ -248,7 +248,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' The current RequestId is excluded, so checking the same request again does not count
             ' itself. UPDLOCK and HOLDLOCK keep the counted range locked until the caller's
             ' transaction ends.
-            If Convert.ToInt64(SilaStoreRepository.Scalar(c, tx,
+            If Convert.ToInt64(VelratoStoreRepository.Scalar(c, tx,
                 "SELECT COUNT(*) FROM dbo.TblWhatsAppOutbox o WITH(UPDLOCK,HOLDLOCK) JOIN sila_web.FinancialMessageSnapshot s ON s.RequestID=o.RequestId WHERE s.Kind=N'message.collection' AND s.AccountID=@a AND o.RequestId<>@r AND o.SourceKind=N'SilaWeb.Financial' AND o.CreatedUtc>DATEADD(day,-1,SYSUTCDATETIME())",
                 "@a", row("AccountID"), "@r", request.RequestId), CultureInfo.InvariantCulture) > 0 Then _
                 Throw New SilaWebRejection("WEB_MESSAGE_DUPLICATE", "")
@@ -276,7 +276,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Function ReadFinancialQueueSource(ByVal c As SqlClient.SqlConnection,
                                                      ByVal tx As SqlClient.SqlTransaction, ByVal requestID As Guid,
                                                      ByVal actor As Long, ByVal source As String) As DataRow
-        Dim rows = SilaStoreRepository.Table(c, tx,
+        Dim rows = VelratoStoreRepository.Table(c, tx,
             "SELECT s.*,t.ContCode,t.MobileNo FROM sila_web.FinancialMessageSnapshot s JOIN dbo.TblTree t ON t.TreeID=s.AccountID WHERE s.RequestID=@r AND s.UserNo=@u AND s.Channel='whatsapp' AND ISNULL(t.Del,0)=0",
             "@r", requestID, "@u", actor)
         ' Zero rows covers another user, another channel and a deleted account alike.
@@ -339,7 +339,7 @@ Partial Public NotInheritable Class SilaWebRequests
             c.Open()
             ' The session context is set before the transaction and before any lookup runs on this
             ' connection.
-            SilaStoreRepository.Exec(c, Nothing,
+            VelratoStoreRepository.Exec(c, Nothing,
                                      "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s",
                                      "@s", sessionID.ToString())
             Using tx = c.BeginTransaction(IsolationLevel.Serializable)
@@ -353,7 +353,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 c, tx, cs, sessionID, actor, accountID, fromDate, toDate, Nothing, 0, Nothing, Nothing,
                     "accounting.accountmovement", False, True)
                 ' Unlike ReadNativeClaimAmount, this lookup does not require a leaf account.
-                Dim root = SilaStoreRepository.Table(c, tx,
+                Dim root = VelratoStoreRepository.Table(c, tx,
                                                      "SELECT t.TreeLevel,(SELECT TOP(1) TreeID_Customer FROM dbo.TblTreeStatic WITH(HOLDLOCK) ORDER BY IDNumber) RootID FROM dbo.TblTree t WITH(HOLDLOCK) WHERE t.TreeID=@a AND ISNULL(t.Del,0)=0",
                     "@a", accountID)
                 If root.Rows.Count <> 1 OrElse IsDBNull(root.Rows(0)("RootID")) OrElse
@@ -377,7 +377,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 If currentBalance <> capture.Amount(2, "__Number_TreeMelsavel") Then _
                     Throw New SilaWebRejection("WEB_REPORT_SOURCE_UNAVAILABLE", "")
                 companyName =
-                    Convert.ToString(SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) Titel FROM dbo.TblInfo WITH(HOLDLOCK)"),
+                    Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) Titel FROM dbo.TblInfo WITH(HOLDLOCK)"),
                                      CultureInfo.InvariantCulture).Trim()
                 ' Authority is checked last, inside the transaction, right before commit.
                 SilaAiArtifactAuthority.VerifyWithin(authority, c, tx)
@@ -415,7 +415,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Function LoadCollectionUser(ByVal c As SqlClient.SqlConnection, ByVal tx As SqlClient.SqlTransaction,
                                                ByVal cs As String, ByVal sessionID As Guid,
                                                ByVal actor As Long) As WebUser
-        Dim ctx = SilaStoreRepository.Table(c, tx,
+        Dim ctx = VelratoStoreRepository.Table(c, tx,
                                             "SELECT SessionID FROM sila_web.v1_ctx() WHERE SessionID=@s AND UserNo=@u", "@s",
                                             sessionID, "@u", actor)
         ' The session must belong to actor, with exactly one matching row.

@@ -17,7 +17,7 @@ Partial Public NotInheritable Class SilaWebRequests
             con.Open()
             ' The session key is set before the transaction starts, so every check inside it runs
             ' with this web session in the context.
-            SilaStoreRepository.Exec(con, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s", "@s", sessionID.ToString())
+            VelratoStoreRepository.Exec(con, Nothing, "EXEC sys.sp_set_session_context @key=N'sila_web_session',@value=@s", "@s", sessionID.ToString())
             ' The user, channel, right and account are checked together in one serializable
             ' transaction. It is committed before the report is read, so the message read and the
             ' enqueue run outside it.
@@ -108,7 +108,7 @@ Partial Public NotInheritable Class SilaWebRequests
     End Sub
     Friend Shared Function CountWaitingIsBranchMemo(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, sessionId As Long) As Boolean
         Try
-            Dim rows = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) r.* FROM sila_web.Request r WHERE r.Kind='stock.count.submit' AND r.State='awaiting_approval' AND ISNULL(r.DocumentID,0)=@d ORDER BY r.ReceivedUtc", "@d", sessionId)
+            Dim rows = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) r.* FROM sila_web.Request r WHERE r.Kind='stock.count.submit' AND r.State='awaiting_approval' AND ISNULL(r.DocumentID,0)=@d ORDER BY r.ReceivedUtc", "@d", sessionId)
             If rows.Rows.Count <> 1 OrElse Not IsDesktopRow(rows.Rows(0)) OrElse Not rows.Columns.Contains("Payload") OrElse IsDBNull(rows.Rows(0)("Payload")) Then Return False
             Dim body As JObject
             Using reader = New JsonTextReader(New IO.StringReader(Convert.ToString(rows.Rows(0)("Payload"), CultureInfo.InvariantCulture))) With {.DateParseHandling = DateParseHandling.None}
@@ -127,7 +127,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Return Tuple.Create(VelratoDocumentNumbering.CarriedSheet, VelratoDocumentNumbering.CarriedPending)
         End If
         Try
-            Dim rows = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) r.* FROM sila_web.Request r WHERE r.Kind='stock.count.submit' AND r.State='awaiting_approval' AND ISNULL(r.DocumentID,0)=@d ORDER BY r.ReceivedUtc", "@d", sessionId)
+            Dim rows = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) r.* FROM sila_web.Request r WHERE r.Kind='stock.count.submit' AND r.State='awaiting_approval' AND ISNULL(r.DocumentID,0)=@d ORDER BY r.ReceivedUtc", "@d", sessionId)
             If rows.Rows.Count <> 1 OrElse Not IsDesktopRow(rows.Rows(0)) OrElse Not rows.Columns.Contains("Payload") OrElse IsDBNull(rows.Rows(0)("Payload")) Then Return Nothing
             Dim body As JObject
             Using reader = New JsonTextReader(New IO.StringReader(Convert.ToString(rows.Rows(0)("Payload"), CultureInfo.InvariantCulture))) With {.DateParseHandling = DateParseHandling.None}
@@ -159,7 +159,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If Not AcceptedReviewCodes(rj).Any(Function(code) CStr(code) = DesktopNumberUsedCode) Then Return ""
         ' UPDLOCK keeps the header row locked until the transaction ends, so the number checked is
         ' the one replaced.
-        Dim head = SilaStoreRepository.Table(c, tx, "DECLARE @t bigint=(SELECT ISNULL(DocumentType,0) FROM dbo.TblSheet WHERE SheetID=@s); IF @t IN(8,9,12,19,20,21) SELECT @t FormType,DocumentNo FROM dbo.TblEsal WITH(UPDLOCK) WHERE DocumentType=@s AND EsalID=@d ELSE IF @t=11 SELECT @t FormType,DocumentNo FROM dbo.TblQaidNo WITH(UPDLOCK) WHERE DocumentType=@s AND DocumentID=@d AND ISNULL(Del,0)<>1 ELSE IF @t=25 SELECT @t FormType,DocumentNo FROM dbo.TblFinancialTxn WITH(UPDLOCK) WHERE DocumentType=@s AND FinancialTxnID=@d ELSE SELECT @t FormType,DocumentNo FROM dbo.TblFatora WITH(UPDLOCK) WHERE DocumentType=@s AND FatoraID=@d", "@s", sheetId, "@d", documentId)
+        Dim head = VelratoStoreRepository.Table(c, tx, "DECLARE @t bigint=(SELECT ISNULL(DocumentType,0) FROM dbo.TblSheet WHERE SheetID=@s); IF @t IN(8,9,12,19,20,21) SELECT @t FormType,DocumentNo FROM dbo.TblEsal WITH(UPDLOCK) WHERE DocumentType=@s AND EsalID=@d ELSE IF @t=11 SELECT @t FormType,DocumentNo FROM dbo.TblQaidNo WITH(UPDLOCK) WHERE DocumentType=@s AND DocumentID=@d AND ISNULL(Del,0)<>1 ELSE IF @t=25 SELECT @t FormType,DocumentNo FROM dbo.TblFinancialTxn WITH(UPDLOCK) WHERE DocumentType=@s AND FinancialTxnID=@d ELSE SELECT @t FormType,DocumentNo FROM dbo.TblFatora WITH(UPDLOCK) WHERE DocumentType=@s AND FatoraID=@d", "@s", sheetId, "@d", documentId)
         If head.Rows.Count <> 1 Then Return ""
         Dim owned = Convert.ToString(head.Rows(0)("DocumentNo"), CultureInfo.InvariantCulture).Trim()
         ' Renumbering happens only while the document's own number still reports used.
@@ -169,9 +169,9 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim src = If(formType = 11L, "", If(formType = 25L, "TblFinancialTxn", If(Array.IndexOf(New Long() {8L, 9L, 12L, 19L, 20L, 21L}, formType) >= 0, "TblEsal", "TblFatora")))
         Dim srcKey = If(src = "TblFinancialTxn", "FinancialTxnID", If(src = "TblEsal", "EsalID", "FatoraID"))
         ' For form type 11 src is empty, so only TblQaidNo and the request row change.
-        If src <> "" Then SilaStoreRepository.Exec(c, tx, "UPDATE dbo." & src & " SET DocumentNo=@n WHERE DocumentType=@s AND " & srcKey & "=@d", "@n", fresh, "@s", sheetId, "@d", documentId)
-        SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaidNo SET DocumentNo=@n WHERE DocumentType=@s AND DocumentID=@d", "@n", fresh, "@s", sheetId, "@d", documentId)
-        SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.Request SET DocumentNo=@n WHERE RequestID=@id", "@n", fresh, "@id", CType(request("RequestID"), Guid))
+        If src <> "" Then VelratoStoreRepository.Exec(c, tx, "UPDATE dbo." & src & " SET DocumentNo=@n WHERE DocumentType=@s AND " & srcKey & "=@d", "@n", fresh, "@s", sheetId, "@d", documentId)
+        VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaidNo SET DocumentNo=@n WHERE DocumentType=@s AND DocumentID=@d", "@n", fresh, "@s", sheetId, "@d", documentId)
+        VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.Request SET DocumentNo=@n WHERE RequestID=@id", "@n", fresh, "@id", CType(request("RequestID"), Guid))
         Return fresh
     End Function
     Private Shared Function DesktopWaits(code As String, field As String) As Boolean
@@ -256,7 +256,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Friend Shared Function DesktopSwitchOn(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction) As Boolean
         ' The inner query runs through sp_executesql so the batch still compiles when the
         ' UseDesktopOffline column is absent. Only the ProgGroupNo 0 row counts.
-        Dim v = SilaStoreRepository.Scalar(c, tx, "IF COL_LENGTH(N'dbo.TblProgSetting',N'UseDesktopOffline') IS NULL SELECT 0 ELSE EXEC sys.sp_executesql N'SELECT CASE WHEN EXISTS(SELECT 1 FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 AND ISNULL(UseDesktopOffline,0)=1) THEN 1 ELSE 0 END'")
+        Dim v = VelratoStoreRepository.Scalar(c, tx, "IF COL_LENGTH(N'dbo.TblProgSetting',N'UseDesktopOffline') IS NULL SELECT 0 ELSE EXEC sys.sp_executesql N'SELECT CASE WHEN EXISTS(SELECT 1 FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 AND ISNULL(UseDesktopOffline,0)=1) THEN 1 ELSE 0 END'")
         Return v IsNot Nothing AndAlso Not IsDBNull(v) AndAlso Convert.ToInt32(v, CultureInfo.InvariantCulture) = 1
     End Function
     Private Shared Function SettingsSqlFor(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, row As DataRow) As String
@@ -292,7 +292,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim kind = Convert.ToString(row("Kind"), CultureInfo.InvariantCulture)
         Dim n As Integer
         If Not Integer.TryParse(Convert.ToString(row("OfflineDevice"), CultureInfo.InvariantCulture), NumberStyles.None, CultureInfo.InvariantCulture, n) Then Throw New SilaWebRejection(DesktopDeviceInvalidCode, "")
-        Dim dev = SilaStoreRepository.Table(c, tx, "SELECT ISNULL(Released,0) Released,ISNULL(Stopped,0) Stopped,SignKey FROM sila_web.PosDevice WHERE DeviceCode=@c AND Kind='desktop'", "@c", n)
+        Dim dev = VelratoStoreRepository.Table(c, tx, "SELECT ISNULL(Released,0) Released,ISNULL(Stopped,0) Stopped,SignKey FROM sila_web.PosDevice WHERE DeviceCode=@c AND Kind='desktop'", "@c", n)
         If dev.Rows.Count <> 1 OrElse Convert.ToBoolean(dev.Rows(0)("Released"), CultureInfo.InvariantCulture) OrElse IsDBNull(dev.Rows(0)("SignKey")) Then Throw New SilaWebRejection(DesktopDeviceInvalidCode, "")
         If Convert.ToBoolean(dev.Rows(0)("Stopped"), CultureInfo.InvariantCulture) Then Throw New SilaWebRejection(DesktopDeviceStoppedCode, "")
         ' Admin-edited resubmissions skip seal verification. All others must match the device's

@@ -28,7 +28,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Checked before CInt so an out-of-range UserNo becomes a seal rejection, not an
         ' OverflowException. The same holds for the branch number below.
         If userNo < 0 OrElse userNo > Integer.MaxValue Then Throw rejected()
-        Dim branch As Object = SilaStoreRepository.Scalar(c, tx,
+        Dim branch As Object = VelratoStoreRepository.Scalar(c, tx,
             "SELECT ISNULL(BranchID,0) FROM sila_web.Session WHERE SessionID=@s",
             "@s", DirectCast(row("SessionID"), Guid))
         If branch Is Nothing OrElse IsDBNull(branch) Then Throw rejected()
@@ -100,7 +100,7 @@ Partial Public NotInheritable Class SilaWebRequests
             OrElse targetGuid = Guid.Empty OrElse targetGuid = DirectCast(row("RequestID"), Guid) Then
             Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "target_request_id")
         End If
-        Dim found As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim found As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT RequestID,Kind,State,Origin,OfflineDevice,OfflineRef,ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID,ISNULL(DocumentNo,N'') DocumentNo " &
             "FROM sila_web.Request WITH(UPDLOCK) WHERE RequestID=@t", "@t", targetGuid)
         ' An unknown target is recorded in the audit trail and reported as done with no effects,
@@ -131,7 +131,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If kind.StartsWith("desktop.", StringComparison.Ordinal) Then Return noEffects
         Select Case tstate
             Case "pending"
-                SilaStoreRepository.Exec(c, tx,
+                VelratoStoreRepository.Exec(c, tx,
                     "UPDATE sila_web.Request SET State='cancelled',ProcessedUtc=SYSUTCDATETIME(),LastActor=0 " &
                     "WHERE RequestID=@t AND State='pending'", "@t", targetGuid)
                 AuditVoid(c, tx, row, targetGuid, "request_cancel", New JObject(
@@ -176,7 +176,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Older schemas may lack Audit.Detail. The Detail insert runs through sp_executesql so
         ' this batch still compiles when the column is absent; an inline INSERT naming a missing
         ' column would fail the whole batch.
-        SilaStoreRepository.Exec(c, tx,
+        VelratoStoreRepository.Exec(c, tx,
             "IF COL_LENGTH(N'sila_web.Audit',N'Detail') IS NULL INSERT sila_web.Audit(Actor,Action,EntityID) VALUES(@u,@a,@e) " &
             "ELSE EXEC sys.sp_executesql N'INSERT sila_web.Audit(Actor,Action,EntityID,Detail) VALUES(@u,@a,@e,@d)'," &
             "N'@u bigint,@a nvarchar(60),@e nvarchar(100),@d nvarchar(max)',@u=@u,@a=@a,@e=@e,@d=@d",
@@ -238,7 +238,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' a new memo is opened.
         Dim priorSession As Long = DesktopCountEarlierSession(c, tx, requestGuid, If(branchRow, row, Nothing), body)
         If priorSession > 0 Then
-            Dim prior As DataTable = SilaStoreRepository.Table(c, tx,
+            Dim prior As DataTable = VelratoStoreRepository.Table(c, tx,
                 "SELECT ISNULL(SheetID,0) SheetID,ISNULL(SessionStatus,N'Draft') SessionStatus," &
                 "ISNULL(DocumentNo,N'') DocumentNo,ISNULL(QaidID,0) QaidID " &
                 "FROM dbo.TblItemJardMemo WHERE JardSessionID=@s AND ISNULL(Del,0)<>1", "@s", priorSession)
@@ -407,7 +407,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If user.RequestedClassification Is Nothing Then Return
         ' Exactly one live row must change. Zero rows, or more than one, is reported as document
         ' not found. CByte throws an overflow for a level outside 0 to 255.
-        If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx,
+        If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx,
                    "UPDATE dbo.TblItemJardMemo SET DocumentClassification=@level " &
                    "WHERE JardSessionID=@s AND ISNULL(Del,0)<>1; SELECT @@ROWCOUNT;",
                    "@level", CByte(user.RequestedClassification.Value), "@s", sessionId), CultureInfo.InvariantCulture) <> 1 Then

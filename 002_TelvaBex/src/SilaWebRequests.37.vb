@@ -85,7 +85,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     ' quantities together. A null expiry matches only undated lines, and a date
                     ' matches only that exact date. Deleted lines are skipped. A line with no
                     ' matching row updates nothing and raises no error.
-                    SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblItemJardMemoLine SET BookKmia=@b, OriginalBookKmia=@b, LedgerKmiaAtCount=@b, CountDate=@d, CountTime=@t, CalcVersion=3 WHERE SessionID=@s AND ItemID=@i AND ISNULL(Del,0)<>1 AND ((@e IS NULL AND SlahiaDate IS NULL) OR (@e IS NOT NULL AND SlahiaDate=@e))", "@b", anchor.BranchBook, "@d", anchor.CountMoment.Date, "@t", anchor.CountMoment.TimeOfDay, "@s", sessionId, "@i", anchor.ItemId, "@e", If(anchor.Expiry.HasValue, CObj(anchor.Expiry.Value), DBNull.Value))
+                    VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblItemJardMemoLine SET BookKmia=@b, OriginalBookKmia=@b, LedgerKmiaAtCount=@b, CountDate=@d, CountTime=@t, CalcVersion=3 WHERE SessionID=@s AND ItemID=@i AND ISNULL(Del,0)<>1 AND ((@e IS NULL AND SlahiaDate IS NULL) OR (@e IS NOT NULL AND SlahiaDate=@e))", "@b", anchor.BranchBook, "@d", anchor.CountMoment.Date, "@t", anchor.CountMoment.TimeOfDay, "@s", sessionId, "@i", anchor.ItemId, "@e", If(anchor.Expiry.HasValue, CObj(anchor.Expiry.Value), DBNull.Value))
                 Next
                 tx.Commit()
             End Using
@@ -165,17 +165,17 @@ Partial Public NotInheritable Class SilaWebRequests
             Dim bookQuantity As Decimal = book.Book
             Dim stock As Object
             If ex.HasValue Then
-                stock = SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(SUM(ISNULL(SlahiaMelsavel,0)),0) FROM dbo.TblSlahiaDate WHERE ItemID=@i AND StoreID=@s AND SlahiaDate=@d", "@i", item, "@s", storeId, "@d", ex.Value)
+                stock = VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(SUM(ISNULL(SlahiaMelsavel,0)),0) FROM dbo.TblSlahiaDate WHERE ItemID=@i AND StoreID=@s AND SlahiaDate=@d", "@i", item, "@s", storeId, "@d", ex.Value)
             Else
                 ' Without an expiry, the stock compared is the store balance minus the sum of the
                 ' dated balances, but only for items that track expiry. That leaves the undated
                 ' remainder: a store balance of 50 with dated rows of 30 and 15 gives 5. A missing
                 ' store row counts as 0.
-                stock = SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL((SELECT TOP(1) StoreMelsavel FROM dbo.TblStoreItem WHERE ItemID=@i AND StoreID=@s),0) - CASE WHEN EXISTS (SELECT 1 FROM dbo.TblItem ix WHERE ix.ItemID=@i AND ISNULL(ix.ItemHasSlahia,0)=1) THEN ISNULL((SELECT SUM(ISNULL(sd.SlahiaMelsavel,0)) FROM dbo.TblSlahiaDate sd WHERE sd.ItemID=@i AND sd.StoreID=@s),0) ELSE 0 END", "@i", item, "@s", storeId)
+                stock = VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL((SELECT TOP(1) StoreMelsavel FROM dbo.TblStoreItem WHERE ItemID=@i AND StoreID=@s),0) - CASE WHEN EXISTS (SELECT 1 FROM dbo.TblItem ix WHERE ix.ItemID=@i AND ISNULL(ix.ItemHasSlahia,0)=1) THEN ISNULL((SELECT SUM(ISNULL(sd.SlahiaMelsavel,0)) FROM dbo.TblSlahiaDate sd WHERE sd.ItemID=@i AND sd.StoreID=@s),0) ELSE 0 END", "@i", item, "@s", storeId)
             End If
             Dim stockQty As Decimal = If(stock Is Nothing OrElse IsDBNull(stock), 0D, Convert.ToDecimal(stock, CultureInfo.InvariantCulture))
             If Math.Abs(stockQty - bookQuantity) > 0.0001D Then
-                Dim name As String = Convert.ToString(SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(ItemName,N'') FROM dbo.TblItem WHERE ItemID=@i", "@i", item), CultureInfo.InvariantCulture).Trim()
+                Dim name As String = Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(ItemName,N'') FROM dbo.TblItem WHERE ItemID=@i", "@i", item), CultureInfo.InvariantCulture).Trim()
                 ' An item with a blank or missing name is reported by its ID.
                 If name = "" Then
                     name = item.ToString(CultureInfo.InvariantCulture)
@@ -266,7 +266,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If Present(lineObject, "branch_book") Then
                 suppliedBranchBook = ShiftBookAmount(lineObject, "branch_book", boxPrefix & "branch_book")
             End If
-            Dim itemRow As DataTable = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) i.ItemName, ISNULL(i.ItemCost,0) ItemCost, u.UnitKmia FROM dbo.TblItem i JOIN dbo.TblUnity u ON u.ItemID=i.ItemID AND u.UnitID=@u WHERE i.ItemID=@i AND ISNULL(i.Del,0)=0", "@i", itemId, "@u", unitId)
+            Dim itemRow As DataTable = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) i.ItemName, ISNULL(i.ItemCost,0) ItemCost, u.UnitKmia FROM dbo.TblItem i JOIN dbo.TblUnity u ON u.ItemID=i.ItemID AND u.UnitID=@u WHERE i.ItemID=@i AND ISNULL(i.Del,0)=0", "@i", itemId, "@u", unitId)
             ' The item must not be deleted, must have the given unit, and that unit's factor must
             ' be positive.
             If itemRow.Rows.Count <> 1 OrElse Convert.ToDecimal(itemRow.Rows(0)("UnitKmia"), CultureInfo.InvariantCulture) <= 0 Then
@@ -274,11 +274,11 @@ Partial Public NotInheritable Class SilaWebRequests
             End If
             Dim stockValue As Object
             If expiryDate.HasValue Then
-                stockValue = SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(SUM(ISNULL(SlahiaMelsavel,0)),0) FROM dbo.TblSlahiaDate WHERE ItemID=@i AND StoreID=@s AND SlahiaDate=@d", "@i", itemId, "@s", storeId, "@d", expiryDate.Value)
+                stockValue = VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(SUM(ISNULL(SlahiaMelsavel,0)),0) FROM dbo.TblSlahiaDate WHERE ItemID=@i AND StoreID=@s AND SlahiaDate=@d", "@i", itemId, "@s", storeId, "@d", expiryDate.Value)
             Else
                 ' With no expiry, the expected book is the item's whole store balance, or 0 when
                 ' the store has no row for it.
-                stockValue = SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL((SELECT TOP(1) StoreMelsavel FROM dbo.TblStoreItem WHERE ItemID=@i AND StoreID=@s),0)", "@i", itemId, "@s", storeId)
+                stockValue = VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL((SELECT TOP(1) StoreMelsavel FROM dbo.TblStoreItem WHERE ItemID=@i AND StoreID=@s),0)", "@i", itemId, "@s", storeId)
             End If
             Dim expectedBookQuantity As Decimal = If(stockValue Is Nothing OrElse IsDBNull(stockValue), 0D, Convert.ToDecimal(stockValue, CultureInfo.InvariantCulture))
             Dim request1 As New SilaItemJardPostRequest With {.SheetID = sheetId, .SheetName = sheetName, .TblNoName = tblNoName, .StoreID = storeId, .TreeCostID = treeCostId, .ItemID = itemId, .ItemName = Convert.ToString(itemRow.Rows(0)("ItemName"), CultureInfo.InvariantCulture), .UnitID = unitId, .UnitFactor = Convert.ToDecimal(itemRow.Rows(0)("UnitKmia"), CultureInfo.InvariantCulture), .PhysicalQuantity = physicalQuantity, .ExpectedBookQuantity = expectedBookQuantity, .ShiftID = 0L, .BaseItemCost = Convert.ToDecimal(itemRow.Rows(0)("ItemCost"), CultureInfo.InvariantCulture), .SlahiaDate = expiryDate, .CountDate = countDate}
@@ -319,7 +319,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Function DesktopCountEarlierSession(c As SqlConnection, tx As SqlTransaction, requestId As Guid, Optional branchRow As DataRow = Nothing, Optional body As JObject = Nothing) As Long
         ' The inner query runs through sp_executesql, so it is compiled only once the Detail
         ' column is known to exist. Without that column the lookup returns 0 instead of failing.
-        Dim direct As Object = SilaStoreRepository.Scalar(c, tx, _
+        Dim direct As Object = VelratoStoreRepository.Scalar(c, tx, _
             "IF COL_LENGTH(N'sila_web.Audit',N'Detail') IS NULL SELECT CONVERT(bigint,0) ELSE " & _
             "EXEC sys.sp_executesql N'SELECT ISNULL((SELECT TOP(1) TRY_CONVERT(bigint,JSON_VALUE(Detail,''$.session_id'')) " & _
             "FROM sila_web.Audit WHERE Action=@a AND EntityID=@e ORDER BY AuditID DESC),0)'," & _
@@ -344,7 +344,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' same offline device with the same offline document_no. The most recent audit row wins.
         ' EntityID holds the request GUID as text, so the join compares both sides lower-cased as
         ' strings.
-        Dim byFallback As Object = SilaStoreRepository.Scalar(c, tx, _
+        Dim byFallback As Object = VelratoStoreRepository.Scalar(c, tx, _
             "IF COL_LENGTH(N'sila_web.Audit',N'Detail') IS NULL SELECT CONVERT(bigint,0) ELSE " & _
             "EXEC sys.sp_executesql N'SELECT ISNULL((SELECT TOP(1) TRY_CONVERT(bigint,JSON_VALUE(a.Detail,''$.session_id'')) " & _
             "FROM sila_web.Audit a JOIN sila_web.Request r ON LOWER(a.EntityID)=LOWER(CONVERT(nvarchar(100),r.RequestID)) " & _
@@ -360,7 +360,7 @@ Partial Public NotInheritable Class SilaWebRequests
             c.Open()
             ' This uses its own connection with no transaction, so the audit row is not rolled
             ' back with the caller's work. When Detail is missing, nothing is written.
-            SilaStoreRepository.Exec(c, Nothing, "IF COL_LENGTH(N'sila_web.Audit',N'Detail') IS NOT NULL EXEC sys.sp_executesql N'INSERT sila_web.Audit(Actor,Action,EntityID,Detail) VALUES(@u,@a,@e,@d)',N'@u bigint,@a nvarchar(60),@e nvarchar(100),@d nvarchar(max)',@u=@u,@a=@a,@e=@e,@d=@d",
+            VelratoStoreRepository.Exec(c, Nothing, "IF COL_LENGTH(N'sila_web.Audit',N'Detail') IS NOT NULL EXEC sys.sp_executesql N'INSERT sila_web.Audit(Actor,Action,EntityID,Detail) VALUES(@u,@a,@e,@d)',N'@u bigint,@a nvarchar(60),@e nvarchar(100),@d nvarchar(max)',@u=@u,@a=@a,@e=@e,@d=@d",
                 "@u", userNo, "@a", DesktopCountSessionAction, "@e", requestId.ToString("D"),
                 "@d", (New JObject(New JProperty("by", "worker"), New JProperty("session_id", sessionId)).ToString(Newtonsoft.Json.Formatting.None)))
         End Using

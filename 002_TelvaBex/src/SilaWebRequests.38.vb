@@ -56,7 +56,7 @@ Partial Public NotInheritable Class SilaWebRequests
                        "SELECT CASE WHEN COL_LENGTH(N'dbo.TblFatora',N'OfflineRef') IS NULL THEN 0 ELSE 1 END") = 1,
                " AND ISNULL(f.OfflineRef,N'') NOT LIKE @own", "")
         ' حركات ما بعد لحظة الالتقاط، دون فواتير هذا الجهاز ذاته.
-        Dim t As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim t As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT TOP(" & (20).ToString(CultureInfo.InvariantCulture) &
             ") MIN(ISNULL(i.ItemName,N'')) ItemName " &
             "FROM dbo.TblFatoraHaraka h " &
@@ -169,7 +169,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
         ' -1 means there is no record: either the table is absent or this request and kind have no
         ' row. A row whose ShiftID is NULL gives 0, which callers treat differently from -1.
-        Dim value As Object = SilaStoreRepository.Scalar(c, tx,
+        Dim value As Object = VelratoStoreRepository.Scalar(c, tx,
             "IF OBJECT_ID(N'sila_web.ShiftAction',N'U') IS NULL " &
             "SELECT CONVERT(bigint,-1) ELSE " &
             "SELECT ISNULL((SELECT TOP(1) ISNULL(ShiftID,0) " &
@@ -235,7 +235,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' only a shift still in status 0 and only this user's open member row.
         Dim shiftId As Long = result.DocumentID
         ' تصحيح وقت الفتح إلى لحظة الالتقاط ما دامت الوردية مفتوحة.
-        SilaStoreRepository.Exec(c, tx,
+        VelratoStoreRepository.Exec(c, tx,
             "UPDATE dbo.TblUserShift SET OpenDate=@d,OpenTime=@t " &
             "WHERE ShiftID=@s AND ISNULL(ShiftStatus,0)=0;" &
             "UPDATE dbo.TblUserShiftMember SET JoinDate=@d,JoinTime=@t " &
@@ -368,7 +368,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Return closeResult
         End If
         ' وقت أعضاء الوردية وسند تصفيتهم = توقيت الإقفال الحقيقي.
-        SilaStoreRepository.Exec(c, tx,
+        VelratoStoreRepository.Exec(c, tx,
             "UPDATE m SET LeaveDate=@d,LeaveTime=@t FROM dbo.TblUserShiftMember m " &
             "JOIN dbo.TblUserShift s ON s.ShiftID=m.ShiftID " &
             "WHERE m.ShiftID=@s AND ISNULL(m.MemberStatus,0)=1 " &
@@ -413,7 +413,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     Not openRef.EndsWith("-" & device, StringComparison.Ordinal) Then
                 Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "open_ref")
             End If
-            Dim openWait As DataTable = SilaStoreRepository.Table(c, tx,
+            Dim openWait As DataTable = VelratoStoreRepository.Table(c, tx,
                 "SELECT TOP(1) State,ISNULL(DocumentID,0) DocumentID,ISNULL(Seq,0) Seq " &
                 "FROM sila_web.Request WHERE Origin='desktop' AND OfflineDevice=@d " &
                 "AND OfflineRef=@r AND Kind='shift.open' " &

@@ -13,7 +13,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Sub DesktopCloseFacts(ByVal c As SqlClient.SqlConnection, ByVal tx As SqlClient.SqlTransaction, ByVal row As DataRow, ByVal shiftId As Long, ByVal offline As OfflineCapture, ByVal moment As DateTime, ByVal openSeq As Long, ByVal reasons As List(Of SilaWebRejection))
         Dim device As String = offline.Device
         Dim seq As Long = Convert.ToInt64(row("Seq"), CultureInfo.InvariantCulture)
-        Dim shift As DataTable = SilaStoreRepository.Table(c, tx, "SELECT OpenDate,OpenTime FROM dbo.TblUserShift WHERE ShiftID=@s", "@s", shiftId)
+        Dim shift As DataTable = VelratoStoreRepository.Table(c, tx, "SELECT OpenDate,OpenTime FROM dbo.TblUserShift WHERE ShiftID=@s", "@s", shiftId)
         ' If the shift row or its OpenDate is absent, this 1900 value makes "CapturedUtc<@open"
         ' match nothing. The gap window then falls back to the device's lowest Seq.
         Dim openedAt As New DateTime(1900, 1, 1, 0, 0, 0, DateTimeKind.Utc)
@@ -29,7 +29,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' is the device's lowest Seq minus one, or @to-1 when the device has no rows. Expected
         ' counts the numbers strictly between. For example, @from=10 and @to=15 expect 11..14,
         ' which is 4.
-        Dim gap As DataTable = SilaStoreRepository.Table(c, tx, "DECLARE @from bigint=CASE WHEN @os>0 THEN @os ELSE ISNULL((SELECT MAX(Seq) FROM sila_web.Request WHERE Origin='desktop' AND OfflineDevice=@d AND Seq<@to AND CapturedUtc<@open),ISNULL((SELECT MIN(Seq) FROM sila_web.Request WHERE Origin='desktop' AND OfflineDevice=@d),@to)-1) END;" & _
+        Dim gap As DataTable = VelratoStoreRepository.Table(c, tx, "DECLARE @from bigint=CASE WHEN @os>0 THEN @os ELSE ISNULL((SELECT MAX(Seq) FROM sila_web.Request WHERE Origin='desktop' AND OfflineDevice=@d AND Seq<@to AND CapturedUtc<@open),ISNULL((SELECT MIN(Seq) FROM sila_web.Request WHERE Origin='desktop' AND OfflineDevice=@d),@to)-1) END;" & _
           "SELECT @to-@from-1 Expected,(SELECT COUNT(DISTINCT Seq) FROM sila_web.Request WHERE Origin='desktop' AND OfflineDevice=@d AND Seq>@from AND Seq<@to) Present," & _
           "(SELECT COUNT(*) FROM sila_web.Request r WHERE r.Origin='desktop' AND r.OfflineDevice=@d AND r.Seq>@from AND r.Seq<@to AND r.SupersededBy IS NULL" & _
           " AND (r.Kind='desktop.gap' OR (r.UserNo=@u AND r.State NOT IN('done','cancelled','awaiting_approval')) OR (r.UserNo=@u AND r.State='awaiting_approval'" & _
@@ -44,7 +44,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' expected 4, present 3 and bad 1 give "2". A negative difference counts as zero.
             If present < expected OrElse bad > 0 Then reasons.Add(New SilaWebRejection(DesktopShiftMissingCode, (Math.Max(0L, expected - present) + bad).ToString(CultureInfo.InvariantCulture)))
         End If
-        Dim wait As Integer = Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, ShiftPendingCountSql, "@s", shiftId), CultureInfo.InvariantCulture)
+        Dim wait As Integer = Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, ShiftPendingCountSql, "@s", shiftId), CultureInfo.InvariantCulture)
         If wait > 0 Then reasons.Add(New SilaWebRejection(DesktopShiftWaitingDocsCode, wait.ToString(CultureInfo.InvariantCulture)))
         ' @own matches any OfflineRef ending in "-" plus this device, so the device's own
         ' documents are not counted as late. A missing or unparsable SaveTime counts as 23:59:59,
@@ -54,8 +54,8 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Bit mask of which tables have OfflineRef: 1 means TblFatora, 2 means TblEsal, 3 means
         ' both. The @own filter is only added where the column exists, so the query still compiles
         ' on schemas without it.
-        Dim ownRefs As Integer = Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT CASE WHEN COL_LENGTH(N'dbo.TblFatora',N'OfflineRef') IS NULL THEN 0 ELSE 1 END+CASE WHEN COL_LENGTH(N'dbo.TblEsal',N'OfflineRef') IS NULL THEN 0 ELSE 2 END"), CultureInfo.InvariantCulture)
-        Dim late As Integer = Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT (SELECT COUNT(*) FROM dbo.TblFatora x WHERE x.ShiftID=@s AND ISNULL(x.Del,0)<>1 AND " & laterDay & If((ownRefs And 1) <> 0, " AND ISNULL(x.OfflineRef,N'') NOT LIKE @own", "") & ")+(SELECT COUNT(*) FROM dbo.TblEsal x WHERE x.ShiftID=@s AND ISNULL(x.Del,0)<>1 AND " & laterDay & If((ownRefs And 2) <> 0, " AND ISNULL(x.OfflineRef,N'') NOT LIKE @own", "") & ")", "@s", shiftId, "@day", moment.Date, "@time", moment.TimeOfDay, "@own", own), CultureInfo.InvariantCulture)
+        Dim ownRefs As Integer = Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT CASE WHEN COL_LENGTH(N'dbo.TblFatora',N'OfflineRef') IS NULL THEN 0 ELSE 1 END+CASE WHEN COL_LENGTH(N'dbo.TblEsal',N'OfflineRef') IS NULL THEN 0 ELSE 2 END"), CultureInfo.InvariantCulture)
+        Dim late As Integer = Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT (SELECT COUNT(*) FROM dbo.TblFatora x WHERE x.ShiftID=@s AND ISNULL(x.Del,0)<>1 AND " & laterDay & If((ownRefs And 1) <> 0, " AND ISNULL(x.OfflineRef,N'') NOT LIKE @own", "") & ")+(SELECT COUNT(*) FROM dbo.TblEsal x WHERE x.ShiftID=@s AND ISNULL(x.Del,0)<>1 AND " & laterDay & If((ownRefs And 2) <> 0, " AND ISNULL(x.OfflineRef,N'') NOT LIKE @own", "") & ")", "@s", shiftId, "@day", moment.Date, "@time", moment.TimeOfDay, "@own", own), CultureInfo.InvariantCulture)
         If late > 0 Then reasons.Add(New SilaWebRejection(DesktopShiftLateDocsCode, late.ToString(CultureInfo.InvariantCulture)))
     End Sub
 
@@ -106,10 +106,10 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Function DesktopPeriodLocked(ByVal c As SqlClient.SqlConnection, ByVal tx As SqlClient.SqlTransaction, ByVal documentDate As DateTime) As Boolean
         ' Latest ToDate of non-deleted periods with TarheelCompleted=1. If any of the three
         ' columns is missing, the result is NULL and this test never locks.
-        Dim closed As Object = SilaStoreRepository.Scalar(c, tx, "SELECT CASE WHEN COL_LENGTH(N'dbo.TblFinancialStatementPeriod',N'TarheelCompleted') IS NULL OR COL_LENGTH(N'dbo.TblFinancialStatementPeriod',N'ToDate') IS NULL OR COL_LENGTH(N'dbo.TblFinancialStatementPeriod',N'Del') IS NULL THEN NULL ELSE (SELECT MAX(ToDate) FROM dbo.TblFinancialStatementPeriod WHERE ISNULL(Del,0)=0 AND ISNULL(TarheelCompleted,0)=1) END")
+        Dim closed As Object = VelratoStoreRepository.Scalar(c, tx, "SELECT CASE WHEN COL_LENGTH(N'dbo.TblFinancialStatementPeriod',N'TarheelCompleted') IS NULL OR COL_LENGTH(N'dbo.TblFinancialStatementPeriod',N'ToDate') IS NULL OR COL_LENGTH(N'dbo.TblFinancialStatementPeriod',N'Del') IS NULL THEN NULL ELSE (SELECT MAX(ToDate) FROM dbo.TblFinancialStatementPeriod WHERE ISNULL(Del,0)=0 AND ISNULL(TarheelCompleted,0)=1) END")
         ' Dates on or before the closed period's end are locked.
         If closed IsNot Nothing AndAlso Not IsDBNull(closed) AndAlso DateTime.Compare(documentDate.Date, Convert.ToDateTime(closed, CultureInfo.InvariantCulture).Date) <= 0 Then Return True
-        Dim owner As Object = SilaStoreRepository.Scalar(c, tx, "SELECT CASE WHEN COL_LENGTH(N'dbo.TblProgSetting',N'YearStartDate') IS NULL THEN NULL ELSE (SELECT MAX(YearStartDate) FROM dbo.TblProgSetting) END")
+        Dim owner As Object = VelratoStoreRepository.Scalar(c, tx, "SELECT CASE WHEN COL_LENGTH(N'dbo.TblProgSetting',N'YearStartDate') IS NULL THEN NULL ELSE (SELECT MAX(YearStartDate) FROM dbo.TblProgSetting) END")
         ' Only dates strictly before the latest YearStartDate are locked. The start day itself is
         ' open.
         Return owner IsNot Nothing AndAlso Not IsDBNull(owner) AndAlso DateTime.Compare(documentDate.Date, Convert.ToDateTime(owner, CultureInfo.InvariantCulture).Date) < 0
@@ -209,14 +209,14 @@ Partial Public NotInheritable Class SilaWebRequests
             If Not Regex.IsMatch(invoiceRef, "^[0-9]{1,30}-[0-9]{2,3}$") OrElse Not invoiceRef.EndsWith("-" & device, System.StringComparison.Ordinal) Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", path & refName)
             ' A 'done' request wins over 'awaiting_approval'. Within the same state, the newest
             ' received request wins.
-            Dim tx1 As DataTable = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID FROM sila_web.Request WHERE Origin='desktop' AND OfflineDevice=@d AND OfflineRef=@r AND State IN('done','awaiting_approval') AND ISNULL(DocumentID,0)>0 AND Kind IN('sale.invoice','sale.return','purchase.invoice','purchase.return','sale.quotation','sale.supplyorder','purchase.quotation','purchase.order','stock.transfer','stock.issue','stock.receipt','stock.opening','manufacturing.create') ORDER BY CASE WHEN State='done' THEN 0 ELSE 1 END,ReceivedUtc DESC", "@d", device, "@r", invoiceRef)
+            Dim tx1 As DataTable = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID FROM sila_web.Request WHERE Origin='desktop' AND OfflineDevice=@d AND OfflineRef=@r AND State IN('done','awaiting_approval') AND ISNULL(DocumentID,0)>0 AND Kind IN('sale.invoice','sale.return','purchase.invoice','purchase.return','sale.quotation','sale.supplyorder','purchase.quotation','purchase.order','stock.transfer','stock.issue','stock.receipt','stock.opening','manufacturing.create') ORDER BY CASE WHEN State='done' THEN 0 ELSE 1 END,ReceivedUtc DESC", "@d", device, "@r", invoiceRef)
             If tx1.Rows.Count = 1 Then
                 docSheet = CLng(NumberOf(tx1.Rows(0), "SheetID"))
                 docId = CLng(NumberOf(tx1.Rows(0), "DocumentID"))
             Else
                 ' The query runs through sp_executesql so the batch still compiles when OfflineRef
                 ' is absent. In that case no row is returned. The lowest FatoraID wins.
-                Dim box As DataTable = SilaStoreRepository.Table(c, tx, "IF COL_LENGTH(N'dbo.TblFatora',N'OfflineRef') IS NOT NULL EXEC sys.sp_executesql N'SELECT TOP(1) DocumentType SheetID,FatoraID DocumentID FROM dbo.TblFatora WHERE OfflineRef=@r AND ISNULL(Del,0)=0 ORDER BY FatoraID',N'@r nvarchar(40)',@r=@r", "@r", invoiceRef)
+                Dim box As DataTable = VelratoStoreRepository.Table(c, tx, "IF COL_LENGTH(N'dbo.TblFatora',N'OfflineRef') IS NOT NULL EXEC sys.sp_executesql N'SELECT TOP(1) DocumentType SheetID,FatoraID DocumentID FROM dbo.TblFatora WHERE OfflineRef=@r AND ISNULL(Del,0)=0 ORDER BY FatoraID',N'@r nvarchar(40)',@r=@r", "@r", invoiceRef)
                 If box.Rows.Count = 1 Then
                     docSheet = CLng(NumberOf(box.Rows(0), "SheetID"))
                     docId = CLng(NumberOf(box.Rows(0), "DocumentID"))
@@ -230,7 +230,7 @@ Partial Public NotInheritable Class SilaWebRequests
             End If
         End If
         If docId > 0L AndAlso docSheet > 0L Then
-            Dim row As DataTable = SilaStoreRepository.Table(c, tx, "SELECT ISNULL(DocumentWait,0) Waiting FROM dbo.TblFatora WHERE FatoraID=@f AND DocumentType=@s AND ISNULL(Del,0)=0", "@f", docId, "@s", docSheet)
+            Dim row As DataTable = VelratoStoreRepository.Table(c, tx, "SELECT ISNULL(DocumentWait,0) Waiting FROM dbo.TblFatora WHERE FatoraID=@f AND DocumentType=@s AND ISNULL(Del,0)=0", "@f", docId, "@s", docSheet)
             ' Only non-deleted TblFatora rows count. A row found through the request log but
             ' absent here also yields 3.
             If row.Rows.Count = 1 Then Return If(NumberOf(row.Rows(0), "Waiting") = 1D, 2, 1)

@@ -44,7 +44,7 @@ Partial Public NotInheritable Class SilaWebRequests
                attempts + 1 < 2880 Then
                 ' The State='pending' filter turns the update into a no-op if the request was
                 ' already processed.
-                SilaStoreRepository.Exec(
+                VelratoStoreRepository.Exec(
                     c,,
                     "UPDATE sila_web.Request SET Attempts=Attempts+1,NextAttemptUtc=DATEADD(second,30,SYSUTCDATETIME()) WHERE RequestID=@id AND State='pending'",
                     "@id", request)
@@ -58,7 +58,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' attempt 1 it is 30 s.
             If transient AndAlso attempts + 1 < 3 Then
                 Dim d = {5, 30, 120}(Math.Min(2, attempts))
-                SilaStoreRepository.Exec(
+                VelratoStoreRepository.Exec(
                     c,,
                     "UPDATE sila_web.Request SET Attempts=Attempts+1,NextAttemptUtc=DATEADD(second,@d,SYSUTCDATETIME()) WHERE RequestID=@id AND State='pending'",
                     "@d", d, "@id", request)
@@ -66,7 +66,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     AuditWorker(c, request, "request_deferred", code, field, d)
                 Return
             End If
-            SilaStoreRepository.Exec(
+            VelratoStoreRepository.Exec(
                 c,,
                 "UPDATE sila_web.Request SET State='failed',ErrorCode=@c,ErrorField=@f,Attempts=Attempts+1,ProcessedUtc=SYSUTCDATETIME() WHERE RequestID=@id AND State='pending'",
                 "@c", code.Substring(0, Math.Min(150, code.Length)),
@@ -83,7 +83,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' The COL_LENGTH check lets this run on schemas without ErrorMessage. Wrapping the
             ' update in sp_executesql defers compiling the column name. The State='failed' filter
             ' applies it only if the failing update above took effect.
-            SilaStoreRepository.Exec(
+            VelratoStoreRepository.Exec(
                 c,,
                 "IF COL_LENGTH(N'sila_web.Request',N'ErrorMessage') IS NOT NULL EXEC sys.sp_executesql N'UPDATE sila_web.Request SET ErrorMessage=@m,ErrorStack=@s WHERE RequestID=@id AND State=''failed''',N'@m nvarchar(1000),@s nvarchar(max),@id uniqueidentifier',@m=@m,@s=@s,@id=@id",
                 "@m", m,
@@ -102,7 +102,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If delaySeconds > 0 Then j.Add("retry_in_seconds", CType(delaySeconds, JToken))
         ' Actor comes from the request row, so no audit row is written if the request does not
         ' exist.
-        SilaStoreRepository.Exec(
+        VelratoStoreRepository.Exec(
             c,,
             "IF COL_LENGTH(N'sila_web.Audit',N'Detail') IS NULL INSERT sila_web.Audit(Actor,Action,EntityID) SELECT UserNo,@a,CONVERT(nvarchar(100),RequestID) FROM sila_web.Request WHERE RequestID=@id ELSE EXEC sys.sp_executesql N'INSERT sila_web.Audit(Actor,Action,EntityID,Detail) SELECT UserNo,@a,CONVERT(nvarchar(100),RequestID),@d FROM sila_web.Request WHERE RequestID=@id',N'@a nvarchar(60),@d nvarchar(max),@id uniqueidentifier',@a=@a,@d=@d,@id=@id",
             "@a", action, "@d", j.ToString(Newtonsoft.Json.Formatting.None), "@id", request)

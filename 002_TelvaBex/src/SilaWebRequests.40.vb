@@ -15,7 +15,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' it is never compiled on a database that lacks sila_web.Request or its Origin column.
         ' There it yields no rows. Only a receipt that is still waiting, not deleted and not yet
         ' tied to an invoice or expense invoice matches, and the newest desktop request wins.
-        Dim rows As DataTable = SilaStoreRepository.Table(c, tx, "IF OBJECT_ID(N'sila_web.Request',N'U') IS NOT NULL AND COL_LENGTH(N'sila_web.Request',N'Origin') IS NOT NULL EXEC sys.sp_executesql N'SELECT TOP(1) r.Payload,r.OfflineDevice FROM sila_web.Request r JOIN dbo.TblEsal e ON e.EsalID=r.DocumentID AND e.DocumentType=r.SheetID WHERE r.SheetID=@s AND r.DocumentID=@e AND r.Origin=''desktop'' AND r.Kind IN(''receipt.collection'',''receipt.payment'') AND r.State=''awaiting_approval'' AND ISNULL(e.Del,0)=0 AND ISNULL(e.DocumentWait,0)=1 AND ISNULL(e.FatoraID,0)=0 AND ISNULL(e.FatoraMasrofID,0)=0 ORDER BY r.ReceivedUtc DESC',N'@s bigint,@e bigint',@s=@s,@e=@e", New Object() {"@s", sheetId, "@e", esalId})
+        Dim rows As DataTable = VelratoStoreRepository.Table(c, tx, "IF OBJECT_ID(N'sila_web.Request',N'U') IS NOT NULL AND COL_LENGTH(N'sila_web.Request',N'Origin') IS NOT NULL EXEC sys.sp_executesql N'SELECT TOP(1) r.Payload,r.OfflineDevice FROM sila_web.Request r JOIN dbo.TblEsal e ON e.EsalID=r.DocumentID AND e.DocumentType=r.SheetID WHERE r.SheetID=@s AND r.DocumentID=@e AND r.Origin=''desktop'' AND r.Kind IN(''receipt.collection'',''receipt.payment'') AND r.State=''awaiting_approval'' AND ISNULL(e.Del,0)=0 AND ISNULL(e.DocumentWait,0)=1 AND ISNULL(e.FatoraID,0)=0 AND ISNULL(e.FatoraMasrofID,0)=0 ORDER BY r.ReceivedUtc DESC',N'@s bigint,@e bigint',@s=@s,@e=@e", New Object() {"@s", sheetId, "@e", esalId})
         Dim payload As JObject = Nothing
         Dim replay As SilaReceiptReplayFields
         Dim hasInvoice As Boolean, hasExpense As Boolean
@@ -466,12 +466,12 @@ Partial Public NotInheritable Class SilaWebRequests
         ' The history table's existence is looked up once per run and cached. When OBJECT_ID
         ' returns NULL, no history is written.
         If Not run.HistoryChecked Then
-            run.HistoryThere = Not IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID('dbo.TblUserHitory')", New Object() {}))
+            run.HistoryThere = Not IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID('dbo.TblUserHitory')", New Object() {}))
             run.HistoryChecked = True
         End If
         If run.HistoryThere Then
             Dim moment As Date = Date.Now
-            SilaStoreRepository.Exec(c, tx, "INSERT dbo.TblUserHitory(DocumentType,DocumentID,HarakaType,EventDate,EventTime,HarakaWasf,UserNo,ComputerName) VALUES(0,0,@h,@date,@time,@w,@u,N'SilaWeb')", New Object() {"@h", action, "@date", moment.Date, "@time", moment.TimeOfDay, "@w", text & "  عند الساعة: " & moment.ToString(CultureInfo.CurrentCulture) & " ", "@u", userNo})
+            VelratoStoreRepository.Exec(c, tx, "INSERT dbo.TblUserHitory(DocumentType,DocumentID,HarakaType,EventDate,EventTime,HarakaWasf,UserNo,ComputerName) VALUES(0,0,@h,@date,@time,@w,@u,N'SilaWeb')", New Object() {"@h", action, "@date", moment.Date, "@time", moment.TimeOfDay, "@w", text & "  عند الساعة: " & moment.ToString(CultureInfo.CurrentCulture) & " ", "@u", userNo})
         End If
     End Sub
 

@@ -76,7 +76,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
         ' UPDLOCK with HOLDLOCK keeps the item row locked until the transaction ends, so the
         ' stored values the card is judged against cannot change before the commit.
-        Dim iData = SilaStoreRepository.Table(c, tx,
+        Dim iData = VelratoStoreRepository.Table(c, tx,
             "SELECT i.* FROM dbo.TblItem i WITH(UPDLOCK,HOLDLOCK) WHERE i.ItemID=@i",
             "@i", itemId)
         If iData.Rows.Count <> 1 OrElse NumberOf(iData.Rows(0), "Del") <> 0 Then
@@ -117,7 +117,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
         ' Locked and read once, before any unit row changes; exactly one default unit row is
         ' expected.
-        Dim unitData = SilaStoreRepository.Table(c, tx,
+        Dim unitData = VelratoStoreRepository.Table(c, tx,
             "SELECT UnitID,ISNULL(UnitName,N'') UnitName FROM dbo.TblUnity WITH(UPDLOCK,HOLDLOCK) WHERE ItemID=@i AND UnitDefult=1",
             "@i", itemId)
         Dim unitNameNew As String = Nothing
@@ -243,14 +243,14 @@ Partial Public NotInheritable Class SilaWebRequests
                     ' Rounded to 3 places, midpoints away from zero, e.g. 1.2345 becomes 1.235;
                     ' the stored values are compared at 3 places too.
                     Dim rowPrice = Math.Round(Amount(urow, "price", upfx & "price", False), 3, MidpointRounding.AwayFromZero)
-                    Dim existing = SilaStoreRepository.Table(c, tx,
+                    Dim existing = VelratoStoreRepository.Table(c, tx,
                         "SELECT UnitID,ISNULL(UnitKmia,0) UnitKmia,ISNULL(UnitSar,0) UnitSar FROM dbo.TblUnity WITH(UPDLOCK,HOLDLOCK) WHERE ItemID=@i AND UnitName=@n",
                         "@i", itemId, "@n", unitName)
                     ' Adding a name the item already has turns into an update of that unit. With
                     ' identical factor and price nothing is written or reported; with different
                     ' values only the force flag overwrites.
                     If existing.Rows.Count = 0 Then
-                        SilaStoreRepository.Exec(c, tx, "INSERT dbo.TblUnity(ItemID,UnitName,UnitKmia,UnitSar,UnitDefult) VALUES(@i,@n,@k,@s,0)",
+                        VelratoStoreRepository.Exec(c, tx, "INSERT dbo.TblUnity(ItemID,UnitName,UnitKmia,UnitSar,UnitDefult) VALUES(@i,@n,@k,@s,0)",
                             "@i", itemId, "@n", unitName, "@k", factor, "@s", rowPrice)
                         CardHistory(c, tx, run, user.UserNo, "إضافة وحدة",
                             "إضافة الوحدة: [ " & unitName & " ]  إلى" & context)
@@ -258,7 +258,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     ElseIf Math.Round(Convert.ToDecimal(existing.Rows(0)("UnitKmia"), Globalization.CultureInfo.InvariantCulture), 3) <> Math.Round(factor, 3) OrElse
                            Math.Round(Convert.ToDecimal(existing.Rows(0)("UnitSar"), Globalization.CultureInfo.InvariantCulture), 3) <> rowPrice Then
                         If run.Force Then
-                            SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblUnity SET UnitKmia=@k,UnitSar=@s WHERE UnitID=@u AND ItemID=@i",
+                            VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblUnity SET UnitKmia=@k,UnitSar=@s WHERE UnitID=@u AND ItemID=@i",
                                 "@k", factor, "@s", rowPrice, "@u", existing.Rows(0)("UnitID"), "@i", itemId)
                             CardHistory(c, tx, run, user.UserNo, "تعديل وحدة",
                                 "تعديل بيانات الوحدة: [ " & unitName & " ]  في" & context)
@@ -270,7 +270,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     End If
                 Case Else
                     Dim unitId = Id(urow, "unit_id", upfx & "unit_id", True)
-                    Dim cur = SilaStoreRepository.Table(c, tx,
+                    Dim cur = VelratoStoreRepository.Table(c, tx,
                         "SELECT UnitID,ISNULL(UnitName,N'') UnitName,ISNULL(UnitKmia,0) UnitKmia,ISNULL(UnitSar,0) UnitSar,ISNULL(UnitDefult,0) UnitDefult FROM dbo.TblUnity WITH(UPDLOCK,HOLDLOCK) WHERE UnitID=@u AND ItemID=@i",
                         "@u", unitId, "@i", itemId)
                     If CStr(urow("op")) = "remove" Then
@@ -288,7 +288,7 @@ Partial Public NotInheritable Class SilaWebRequests
                             run.Refused.Add("حذف الوحدة " & unitName)
                             Continue For
                         End If
-                        SilaStoreRepository.Exec(c, tx, "DELETE FROM dbo.TblUnity WHERE UnitID=@u AND ItemID=@i", "@u", unitId, "@i", itemId)
+                        VelratoStoreRepository.Exec(c, tx, "DELETE FROM dbo.TblUnity WHERE UnitID=@u AND ItemID=@i", "@u", unitId, "@i", itemId)
                         CardHistory(c, tx, run, user.UserNo, "حذف وحدة",
                             "حذف الوحدة: [ " & unitName & " ]  من" & context)
                         run.Applied.Add(ukey)
@@ -340,7 +340,7 @@ Partial Public NotInheritable Class SilaWebRequests
                         End Select
                     Next
                     If unitSets.Count > 0 Then
-                        SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblUnity SET " & String.Join(",", unitSets) &
+                        VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblUnity SET " & String.Join(",", unitSets) &
                             " WHERE UnitID=@u AND ItemID=@i", unitParams.ToArray())
                         CardHistory(c, tx, run, user.UserNo, "تعديل وحدة",
                             "تعديل بيانات الوحدة: [ " & unitName0 & " ]  في" & context)
@@ -364,7 +364,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Dim bcode = Text(row, "barcode", ImportMaxColumns, "barcodes[" & bi.ToString(Globalization.CultureInfo.InvariantCulture) & "].barcode")
             ' The ordering prefers this item's own row, so a code held by this item and by another
             ' item counts as this item's barcode.
-            Dim bcRow = SilaStoreRepository.Table(c, tx,
+            Dim bcRow = VelratoStoreRepository.Table(c, tx,
                 "SELECT TOP(1) BarcodeID,ISNULL(ItemID,0) ItemID FROM dbo.TblBarcode WITH(UPDLOCK,HOLDLOCK) WHERE ItemBarcode=@b ORDER BY CASE WHEN ItemID=@i THEN 0 ELSE 1 END,BarcodeID",
                 "@b", bcode, "@i", itemId)
             If CStr(row("op")) = "remove" Then
@@ -376,7 +376,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     Continue For
                 End If
                 ' Deletes every row with this code for this item, not only the row read above.
-                SilaStoreRepository.Exec(c, tx, "DELETE FROM dbo.TblBarcode WHERE ItemBarcode=@b AND ItemID=@i", "@b", bcode, "@i", itemId)
+                VelratoStoreRepository.Exec(c, tx, "DELETE FROM dbo.TblBarcode WHERE ItemBarcode=@b AND ItemID=@i", "@b", bcode, "@i", itemId)
                 CardHistory(c, tx, run, user.UserNo, "حذف باركود",
                     "حذف الباركود: [ " & bcode & " ]  من" & context)
                 run.Applied.Add(bkey)
@@ -406,7 +406,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ElseIf Present(row, "unit_name") Then
                 ' The lookup reads the live table, so a unit added in step 4 can be named; when
                 ' names repeat, the lowest UnitID is used.
-                Dim r = SilaStoreRepository.Scalar(c, tx,
+                Dim r = VelratoStoreRepository.Scalar(c, tx,
                     "SELECT TOP(1) UnitID FROM dbo.TblUnity WHERE ItemID=@i AND UnitName=@n ORDER BY UnitID",
                     "@i", itemId, "@n", Text(row, "unit_name", 50, "barcodes[" & bi.ToString(Globalization.CultureInfo.InvariantCulture) & "].unit_name"))
                 If r IsNot Nothing AndAlso Not IsDBNull(r) Then unitId = Convert.ToInt64(r, Globalization.CultureInfo.InvariantCulture)
@@ -418,7 +418,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 run.Refused.Add("وحدة الباركود " & bcode)
                 Continue For
             End If
-            SilaStoreRepository.Exec(c, tx, "INSERT dbo.TblBarcode(ItemID,BarcodeUnitID,ItemBarcode) VALUES(@i,@u,@b)",
+            VelratoStoreRepository.Exec(c, tx, "INSERT dbo.TblBarcode(ItemID,BarcodeUnitID,ItemBarcode) VALUES(@i,@u,@b)",
                 "@i", itemId, "@u", unitId, "@b", bcode)
             CardHistory(c, tx, run, user.UserNo, "إضافة باركود",
                 "إضافة الباركود: [ " & bcode & " ]  إلى" & context)
@@ -428,7 +428,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Recomputed after any add or remove; when no barcode without Alhozma is left, the
         ' subquery gives NULL and the default barcode is cleared.
         If barcodesTouched Then
-            SilaStoreRepository.Exec(c, tx,
+            VelratoStoreRepository.Exec(c, tx,
                 "UPDATE dbo.TblItem SET DefultItemBarcode=(SELECT TOP(1) ItemBarcode FROM dbo.TblBarcode WHERE ItemID=TblItem.ItemID AND (Alhozma IS NULL OR Alhozma='')) WHERE ItemID=@i",
                 "@i", itemId)
         End If

@@ -86,12 +86,12 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim fields As New JObject(New JProperty("subledger_control_id", controlId),
                                   New JProperty("subledger_party_id", partyId))
         Dim accountId As Integer = SubLedgerAccount(c, tx, user, fields, "", True, True)
-        Dim linkRaw = SilaStoreRepository.Scalar(c, tx,
+        Dim linkRaw = VelratoStoreRepository.Scalar(c, tx,
             "SELECT TOP(1) LinkID FROM dbo.TblPartyLink WHERE TreeID=@t AND PartyID=@p AND Del=0 ORDER BY LinkID DESC",
             "@t", accountId, "@p", partyId)
         ' A missing link is reported as 0.
         Dim linkId As Long = If(linkRaw Is Nothing OrElse IsDBNull(linkRaw), 0, Convert.ToInt64(linkRaw, CultureInfo.InvariantCulture))
-        Dim info = SilaStoreRepository.Table(c, tx,
+        Dim info = VelratoStoreRepository.Table(c, tx,
             "SELECT CONVERT(nvarchar(100),t.TreeNum) TreeNum,ISNULL(p.PartyName,N'') PartyName FROM dbo.TblTree t CROSS JOIN dbo.TblParty p WHERE t.TreeID=@t AND p.PartyID=@p",
             "@t", accountId, "@p", partyId)
         ' When the account or party row is not found, the number and name stay empty in the reply
@@ -166,7 +166,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
 
         Dim key As Long = BranchDocTargetKey(c, tx, row, facts)
-        Dim header As DataTable = If(key > 0, SilaStoreRepository.Table(c, tx,
+        Dim header As DataTable = If(key > 0, VelratoStoreRepository.Table(c, tx,
             "SELECT f.*,s.DocumentType AS FormType FROM dbo.TblFatora f WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType WHERE f.IDNumber=@k", "@k", key), Nothing)
         If header Is Nothing OrElse header.Rows.Count <> 1 OrElse NumberOf(header.Rows(0), "Del") <> 0D Then
             ' Deleting a missing or deleted invoice counts as done, so a repeated delete request
@@ -180,12 +180,12 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim fatoraID As Integer = CInt(NumberOf(header.Rows(0), "FatoraID"))
         ' The counts are discarded. These reads only take update and range locks on the invoice
         ' lines, so no other writer can change them between the fingerprint check and the edit.
-        SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblFatoraHaraka WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@d AND DocumentType=@s", "@d", fatoraID, "@s", documentType)
+        VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblFatoraHaraka WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@d AND DocumentType=@s", "@d", fatoraID, "@s", documentType)
         For Each table In New String() {"TblFatoraExpense", "TblFatoraNisba", "TblSerialNumber"}
             ' The optional tables are checked with OBJECT_ID and queried through sp_executesql, so
             ' a database without one of them skips it instead of failing to compile. Table names
             ' come only from the fixed array above.
-            SilaStoreRepository.Exec(c, tx,
+            VelratoStoreRepository.Exec(c, tx,
                 "IF OBJECT_ID(N'dbo." & table & "',N'U') IS NOT NULL EXEC sys.sp_executesql N'SELECT COUNT(*) FROM dbo." & table & " WITH(UPDLOCK,HOLDLOCK) WHERE FatoraID=@d AND DocumentType=@s',N'@d bigint,@s bigint',@d=@d,@s=@s",
                 "@d", fatoraID, "@s", documentType)
         Next
@@ -294,11 +294,11 @@ Partial Public NotInheritable Class SilaWebRequests
         ' is taken.
         If facts.CompanyKey > 0 Then Return facts.CompanyKey
         If facts.OriginRef = "" Then Return 0
-        Dim origin As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim origin As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT TOP(1) ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID FROM sila_web.Request WHERE Origin='desktop' AND OfflineDevice=@d AND OfflineRef=@r AND State IN('done','awaiting_approval') AND ISNULL(DocumentID,0)>0 AND Kind NOT LIKE 'desktop.%' AND Kind NOT LIKE 'branch.doc.%' ORDER BY ProcessedUtc DESC",
             "@d", Convert.ToString(row("OfflineDevice"), CultureInfo.InvariantCulture), "@r", facts.OriginRef)
         If origin.Rows.Count = 0 Then Return 0
-        Dim raw = SilaStoreRepository.Scalar(c, tx,
+        Dim raw = VelratoStoreRepository.Scalar(c, tx,
             "SELECT TOP(1) IDNumber FROM dbo.TblFatora WHERE FatoraID=@d AND DocumentType=@s ORDER BY IDNumber",
             "@d", origin.Rows(0)("DocumentID"), "@s", origin.Rows(0)("SheetID"))
         Return If(raw Is Nothing OrElse IsDBNull(raw), 0, Convert.ToInt64(raw, CultureInfo.InvariantCulture))

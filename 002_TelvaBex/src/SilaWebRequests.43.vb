@@ -71,7 +71,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If IsStockDocument(t.Kind) Then
                 If IsOrderKind(t.Kind) Then
                     ' Order kinds only get their waiting flag back; nothing is unposted.
-                    SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET DocumentWait=1 WHERE FatoraID=@d AND DocumentType=@s", "@d", t.DocumentID, "@s", t.SheetID)
+                    VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET DocumentWait=1 WHERE FatoraID=@d AND DocumentType=@s", "@d", t.DocumentID, "@s", t.SheetID)
                 Else
                     SilaInvoiceEntryService.UnpostWebLegacyDocument(c, tx, t.SheetID, t.DocumentID, CInt(user.UserNo))
                 End If
@@ -241,9 +241,9 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim resultJson As String = If(resultObject Is Nothing, outcome.ResultJson, resultObject.ToString(Formatting.None))
         ' Both writes match only a request still awaiting approval, so a request closed meanwhile
         ' is left as it is.
-        SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.Request SET DocumentID=@d,DocumentNo=@n WHERE RequestID=@id AND State='awaiting_approval'", "@d", outcome.DocumentID, "@n", If(outcome.DocumentNo, ""), "@id", requestId)
+        VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.Request SET DocumentID=@d,DocumentNo=@n WHERE RequestID=@id AND State='awaiting_approval'", "@d", outcome.DocumentID, "@n", If(outcome.DocumentNo, ""), "@id", requestId)
         ' ResultCode and ResultJson are written only where the column exists
-        SilaStoreRepository.Exec(c, tx, "IF COL_LENGTH(N'sila_web.Request',N'ResultJson') IS NOT NULL EXEC sys.sp_executesql N'UPDATE sila_web.Request SET ResultCode=@r,ResultJson=@j WHERE RequestID=@id AND State=''awaiting_approval''',N'@r varchar(60),@j nvarchar(max),@id uniqueidentifier',@r=@r,@j=@j,@id=@id", "@r", If(outcome.ResultCode <> "", CObj(outcome.ResultCode), DBNull.Value), "@j", resultJson, "@id", requestId)
+        VelratoStoreRepository.Exec(c, tx, "IF COL_LENGTH(N'sila_web.Request',N'ResultJson') IS NOT NULL EXEC sys.sp_executesql N'UPDATE sila_web.Request SET ResultCode=@r,ResultJson=@j WHERE RequestID=@id AND State=''awaiting_approval''',N'@r varchar(60),@j nvarchar(max),@id uniqueidentifier',@r=@r,@j=@j,@id=@id", "@r", If(outcome.ResultCode <> "", CObj(outcome.ResultCode), DBNull.Value), "@j", resultJson, "@id", requestId)
     End Sub
 
     ''' <summary>applies the branch version of a waiting desktop request</summary>
@@ -258,10 +258,10 @@ Partial Public NotInheritable Class SilaWebRequests
         Using connection As New SqlConnection(connectionString)
             connection.Open()
             Using transaction As SqlTransaction = connection.BeginTransaction()
-                SilaStoreRepository.DemandWritable(connection, transaction)
+                VelratoStoreRepository.DemandWritable(connection, transaction)
                 ' UPDLOCK holds the row until commit, so a concurrent apply or keep cannot pass
                 ' the state checks below in between.
-                Dim requestTable As DataTable = SilaStoreRepository.Table(connection, transaction, "SELECT Kind,State,Origin FROM sila_web.Request WITH(UPDLOCK,ROWLOCK) WHERE RequestID=@id", "@id", requestId)
+                Dim requestTable As DataTable = VelratoStoreRepository.Table(connection, transaction, "SELECT Kind,State,Origin FROM sila_web.Request WITH(UPDLOCK,ROWLOCK) WHERE RequestID=@id", "@id", requestId)
                 ' An unknown id or a request not raised by the desktop returns False and changes
                 ' nothing.
                 If requestTable.Rows.Count <> 1 OrElse Convert.ToString(requestTable.Rows(0)("Origin"), CultureInfo.InvariantCulture) <> DesktopOrigin Then
@@ -277,14 +277,14 @@ Partial Public NotInheritable Class SilaWebRequests
                 End If
                 ' The state guard is repeated so the write only ever closes a request that is
                 ' still waiting.
-                SilaStoreRepository.Exec(connection, transaction, "UPDATE sila_web.Request SET State='done',LastActor=@a,ProcessedUtc=SYSUTCDATETIME() WHERE RequestID=@id AND State='awaiting_approval'", "@a", actor, "@id", requestId)
+                VelratoStoreRepository.Exec(connection, transaction, "UPDATE sila_web.Request SET State='done',LastActor=@a,ProcessedUtc=SYSUTCDATETIME() WHERE RequestID=@id AND State='awaiting_approval'", "@a", actor, "@id", requestId)
                 ' The kept code is written only where the ResultJson column exists, the same gate
                 ' as for waiting results.
-                SilaStoreRepository.Exec(connection, transaction, "IF COL_LENGTH(N'sila_web.Request',N'ResultJson') IS NOT NULL EXEC sys.sp_executesql N'UPDATE sila_web.Request SET ResultCode=@r WHERE RequestID=@id',N'@r varchar(60),@id uniqueidentifier',@r=@r,@id=@id", "@r", BranchDocKeptCode, "@id", requestId)
+                VelratoStoreRepository.Exec(connection, transaction, "IF COL_LENGTH(N'sila_web.Request',N'ResultJson') IS NOT NULL EXEC sys.sp_executesql N'UPDATE sila_web.Request SET ResultCode=@r WHERE RequestID=@id',N'@r varchar(60),@id uniqueidentifier',@r=@r,@id=@id", "@r", BranchDocKeptCode, "@id", requestId)
                 Dim detail As New JObject(New JProperty("by", DesktopOrigin), New JProperty("kind", kind), New JProperty("code", BranchDocKeptCode))
                 ' Detail is named only inside sp_executesql, so the batch still compiles where the
                 ' column is missing and the audit row is written without it.
-                SilaStoreRepository.Exec(connection, transaction, "IF COL_LENGTH(N'sila_web.Audit',N'Detail') IS NULL INSERT sila_web.Audit(Actor,Action,EntityID) VALUES(@u,@a,@e) ELSE EXEC sys.sp_executesql N'INSERT sila_web.Audit(Actor,Action,EntityID,Detail) VALUES(@u,@a,@e,@d)',N'@u bigint,@a nvarchar(60),@e nvarchar(100),@d nvarchar(max)',@u=@u,@a=@a,@e=@e,@d=@d", "@u", actor, "@a", "request_kept_company", "@e", requestId.ToString(), "@d", detail.ToString(Formatting.None))
+                VelratoStoreRepository.Exec(connection, transaction, "IF COL_LENGTH(N'sila_web.Audit',N'Detail') IS NULL INSERT sila_web.Audit(Actor,Action,EntityID) VALUES(@u,@a,@e) ELSE EXEC sys.sp_executesql N'INSERT sila_web.Audit(Actor,Action,EntityID,Detail) VALUES(@u,@a,@e,@d)',N'@u bigint,@a nvarchar(60),@e nvarchar(100),@d nvarchar(max)',@u=@u,@a=@a,@e=@e,@d=@d", "@u", actor, "@a", "request_kept_company", "@e", requestId.ToString(), "@d", detail.ToString(Formatting.None))
                 transaction.Commit()
                 Return True
             End Using

@@ -19,7 +19,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If actor < 0 OrElse New SilaWebSyncCenterService(connectionString, actor).CanView() = False Then Return False
         Using connection As New SqlConnection(connectionString)
             connection.Open()
-            Dim request = SilaStoreRepository.Table(connection, Nothing,
+            Dim request = VelratoStoreRepository.Table(connection, Nothing,
                 "SELECT Kind,Payload,LocalDate,ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID FROM sila_web.Request WHERE RequestID=@id",
                 "@id", requestId)
             If request.Rows.Count <> 1 Then Return False
@@ -47,13 +47,13 @@ Partial Public NotInheritable Class SilaWebRequests
             ' matching TblFatora IDNumber.
             Dim key = If(Present(envelope, "company_key"), Id(envelope, "company_key", "company_key", False), 0L)
             If key <= 0L AndAlso CLng(NumberOf(request.Rows(0), "DocumentID")) > 0 Then
-                Dim bridge = SilaStoreRepository.Scalar(connection, Nothing,
+                Dim bridge = VelratoStoreRepository.Scalar(connection, Nothing,
                     "SELECT TOP(1) IDNumber FROM dbo.TblFatora WHERE FatoraID=@d AND DocumentType=@s ORDER BY IDNumber",
                     "@d", request.Rows(0)("DocumentID"), "@s", request.Rows(0)("SheetID"))
                 If bridge IsNot Nothing AndAlso Not IsDBNull(bridge) Then key = Convert.ToInt64(bridge, CultureInfo.InvariantCulture)
             End If
             If key > 0 Then
-                Dim header = SilaStoreRepository.Table(connection, Nothing,
+                Dim header = VelratoStoreRepository.Table(connection, Nothing,
                     "SELECT * FROM dbo.TblFatora WHERE IDNumber=@k", "@k", key)
                 If header.Rows.Count = 1 Then
                     Dim row = header.Rows(0)
@@ -76,7 +76,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     Dim index = 0
                     ' Hidden rows are skipped. Lines are numbered from 1 in IDNumber order, so
                     ' they pair by position with the branch's body lines.
-                    For Each line As DataRow In SilaStoreRepository.Table(connection, Nothing,
+                    For Each line As DataRow In VelratoStoreRepository.Table(connection, Nothing,
                         "SELECT * FROM dbo.TblFatoraHaraka WHERE FatoraID=@d AND DocumentType=@s AND ISNULL(HideRow,0)=0 ORDER BY IDNumber",
                         "@d", row("FatoraID"), "@s", row("DocumentType")).Rows
                         index += 1
@@ -125,7 +125,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' Only a strictly positive integer value is looked up. Empty, "0" or decimal text such
             ' as "12.5" stays as it is. Each row that qualifies costs one query.
             If ComparisonNameSql.TryGetValue(code, sql) AndAlso Long.TryParse(Convert.ToString(row("Value"), CultureInfo.InvariantCulture), NumberStyles.Integer, CultureInfo.InvariantCulture, sourceId) AndAlso sourceId > 0 Then
-                Dim display = SilaStoreRepository.Scalar(c, Nothing, sql, "@v", sourceId)
+                Dim display = VelratoStoreRepository.Scalar(c, Nothing, sql, "@v", sourceId)
                 If display IsNot Nothing AndAlso Not IsDBNull(display) Then
                     Dim displayText = Convert.ToString(display, CultureInfo.InvariantCulture).Trim()
                     row("Value") = displayText
@@ -205,7 +205,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' still succeed.
         If family = "T"c AndAlso Not ObjectExists(c, Nothing, "dbo.TblFinancialTxn") Then Return True
         ' Re-read in full because BranchDocOtherKey needs OfflineDevice.
-        Dim request = SilaStoreRepository.Table(c, Nothing,
+        Dim request = VelratoStoreRepository.Table(c, Nothing,
             "SELECT * FROM sila_web.Request WHERE RequestID=@id", "@id", requestId)
         If request.Rows.Count <> 1 Then Return False
         Dim facts = New BranchDocFacts() With {
@@ -221,7 +221,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 Case "E"c : headerSql = "SELECT * FROM dbo.TblEsal WHERE IDNumber=@k"
                 Case Else : headerSql = "SELECT * FROM dbo.TblFinancialTxn WHERE IDNumber=@k"
             End Select
-            Dim header = SilaStoreRepository.Table(c, Nothing, headerSql, "@k", key)
+            Dim header = VelratoStoreRepository.Table(c, Nothing, headerSql, "@k", key)
             If header.Rows.Count = 1 Then
                 Dim row = header.Rows(0)
                 If Not ComparisonCleared(c, connectionString, actor, row) Then
@@ -258,7 +258,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     Dim index = 0
                     ' Deleted journal lines are skipped and the rest are numbered in IDNumber
                     ' order.
-                    For Each line As DataRow In SilaStoreRepository.Table(c, Nothing,
+                    For Each line As DataRow In VelratoStoreRepository.Table(c, Nothing,
                         "SELECT TreeID,ma,da,Note FROM dbo.TblQaid WHERE QaidID=@q AND ISNULL(Del,0)=0 ORDER BY IDNumber",
                         "@q", qaidKey).Rows
                         index += 1
@@ -335,7 +335,7 @@ Partial Public NotInheritable Class SilaWebRequests
                       "WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType LEFT JOIN dbo.TblQaidNo n ON n.QaidID=f.QaidID " &
                       "LEFT JOIN dbo.TblTree t ON t.TreeID=f.HeaderTreeID WHERE f.IDNumber=@k"
         End Select
-        Dim t = SilaStoreRepository.Table(c, tx, sql, "@k", key)
+        Dim t = VelratoStoreRepository.Table(c, tx, sql, "@k", key)
         If t.Rows.Count <> 1 Then Return Nothing
         Return t.Rows(0)
     End Function
@@ -352,7 +352,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If facts.OriginRef = "" Then Return 0
         ' Requests of the desktop.* and branch.doc.* kinds are excluded, so an origin can only
         ' resolve to the request that first created the document.
-        Dim echo = SilaStoreRepository.Table(c, tx,
+        Dim echo = VelratoStoreRepository.Table(c, tx,
             "SELECT TOP(1) ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID FROM sila_web.Request " &
             "WHERE Origin='desktop' AND OfflineDevice=@d AND OfflineRef=@r AND State IN('done','awaiting_approval') " &
             "AND ISNULL(DocumentID,0)>0 AND Kind NOT LIKE 'desktop.%' AND Kind NOT LIKE 'branch.doc.%' " &
@@ -365,7 +365,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Case "Q"c : locator = "SELECT TOP(1) QaidID FROM dbo.TblQaidNo WHERE DocumentID=@d AND DocumentType=@s ORDER BY QaidID"
             Case Else : locator = "SELECT TOP(1) IDNumber FROM dbo.TblFinancialTxn WHERE FinancialTxnID=@d AND DocumentType=@s ORDER BY IDNumber"
         End Select
-        Dim bridge = SilaStoreRepository.Scalar(c, tx, locator, "@d", echo.Rows(0)("DocumentID"), "@s", echo.Rows(0)("SheetID"))
+        Dim bridge = VelratoStoreRepository.Scalar(c, tx, locator, "@d", echo.Rows(0)("DocumentID"), "@s", echo.Rows(0)("SheetID"))
         Return If(bridge Is Nothing OrElse IsDBNull(bridge), 0L,
                   Convert.ToInt64(bridge, CultureInfo.InvariantCulture))
     End Function

@@ -53,7 +53,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim qaid As Long = CLng(NumberOf(header, "QaidID"))
         ' The count is discarded. The query runs for the update locks it takes on the journal
         ' lines, which HOLDLOCK keeps until the transaction ends.
-        If qaid > 0L Then SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblQaid WITH(UPDLOCK,HOLDLOCK) WHERE QaidID=@q", "@q", qaid)
+        If qaid > 0L Then VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblQaid WITH(UPDLOCK,HOLDLOCK) WHERE QaidID=@q", "@q", qaid)
 
         Dim desktop As String = SilaBranchDocPrint.Compute(c, tx, family, key, facts.OriginRef = "")
         ' The fingerprint must match byte for byte (ordinal). A forced change skips this check.
@@ -288,7 +288,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If newDate.HasValue Then
             ' QaidDate is updated through sp_executesql so the batch still compiles when that
             ' column does not exist.
-            SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET DocumentDate=@d WHERE EsalID=@e AND DocumentType=@s; UPDATE dbo.TblQaidNo SET DocumentDate=@d WHERE QaidID=@q; IF COL_LENGTH(N'dbo.TblQaidNo',N'QaidDate') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo.TblQaidNo SET QaidDate=@d WHERE QaidID=@q',N'@d date,@q bigint',@d=@d,@q=@q", "@d", newDate.Value, "@e", t.DocumentID, "@s", t.SheetID, "@q", result.QaidID)
+            VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET DocumentDate=@d WHERE EsalID=@e AND DocumentType=@s; UPDATE dbo.TblQaidNo SET DocumentDate=@d WHERE QaidID=@q; IF COL_LENGTH(N'dbo.TblQaidNo',N'QaidDate') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo.TblQaidNo SET QaidDate=@d WHERE QaidID=@q',N'@d date,@q bigint',@d=@d,@q=@q", "@d", newDate.Value, "@e", t.DocumentID, "@s", t.SheetID, "@q", result.QaidID)
         End If
         ' The replacement may return a different QaidID. Storing it here means the approval below
         ' and the caller's outcome use the current one.
@@ -324,7 +324,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If SilaQaidDocumentCommandService.SetPostingStateWithin(c, tx, t.QaidID, t.SheetID, 1, user.UserNo) <> "" Then _
                 Throw New SilaWebRejection("WEB_DOCUMENT_CHANGED", "document_id")
             If Not SkipBalances(c, tx) Then SilaInventoryAtomicOperations.RefreshJournal(t.QaidID, c, tx)
-            For Each currencyRow As DataRow In SilaStoreRepository.Table(c, tx,
+            For Each currencyRow As DataRow In VelratoStoreRepository.Table(c, tx,
                 "SELECT DISTINCT CurrID FROM dbo.TblQaid WHERE QaidID=@q AND ISNULL(Del,0)<>1",
                 "@q", t.QaidID).Rows
                 SilaReceiptEntryService.RecalculateCurrencyCost(c, tx, CInt(NumberOf(currencyRow, "CurrID")), BaseCurrency(c, tx))
@@ -334,7 +334,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
         ' The first line by IDNumber supplies the default cost centre, currency and rate. With no
         ' lines, all three are 0.
-        Dim existing As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim existing As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT TOP(1) ISNULL(TreeCostID,0) TreeCostID,ISNULL(CurrID,0) CurrID,ISNULL(CurrSarf,0) CurrSarf FROM dbo.TblQaid WHERE QaidID=@q ORDER BY IDNumber", "@q", t.QaidID)
         Dim existingCostCenter As Integer = If(existing.Rows.Count = 0, 0, CInt(NumberOf(existing.Rows(0), "TreeCostID")))
         Dim draft As SilaJournalEntryDraft = If(existing.Rows.Count = 0,
@@ -349,7 +349,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' These are the project/item pairs already on the journal, passed on so they remain
         ' accepted on the edited lines.
         Dim preservedPairs As New HashSet(Of String)(StringComparer.Ordinal)
-        For Each existingRow As DataRow In SilaStoreRepository.Table(c, tx,
+        For Each existingRow As DataRow In VelratoStoreRepository.Table(c, tx,
             "SELECT DISTINCT ISNULL(ProjectID,0) P,ISNULL(ProjectItemID,0) I FROM dbo.TblQaid WHERE QaidID=@q",
             "@q", t.QaidID).Rows
             preservedPairs.Add(PairKey(CLng(NumberOf(existingRow, "P")), CLng(NumberOf(existingRow, "I"))))

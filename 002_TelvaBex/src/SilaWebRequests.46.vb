@@ -43,7 +43,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim heldProjects As New HashSet(Of String)(StringComparer.Ordinal)
         ' Project and item pairs already on the existing journal are collected, with null read as
         ' 0. They are handed to PrepareFinancialTxn alongside the new body.
-        For Each er As DataRow In SilaStoreRepository.Table(c, tx, "SELECT DISTINCT ISNULL(ProjectID,0) P,ISNULL(ProjectItemID,0) I FROM dbo.TblQaid WHERE QaidID=@q", "@q", t.QaidID).Rows
+        For Each er As DataRow In VelratoStoreRepository.Table(c, tx, "SELECT DISTINCT ISNULL(ProjectID,0) P,ISNULL(ProjectItemID,0) I FROM dbo.TblQaid WHERE QaidID=@q", "@q", t.QaidID).Rows
             heldProjects.Add(PairKey(Convert.ToInt64(NumberOf(er, "P")), Convert.ToInt64(NumberOf(er, "I"))))
         Next
         Dim draft As SilaFinancialTxnDraft = PrepareFinancialTxn(c, tx, user, body, t.SheetID, DocDimsOf(t.Header), Convert.ToInt64(NumberOf(t.Header, "HeaderTreeCostID")), Convert.ToInt32(NumberOf(t.Header, "CurrID")), NumberOf(t.Header, "CurrSarf"), heldProjects)
@@ -79,11 +79,11 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Only the newest completed or awaiting-approval desktop request for this device and
         ' reference counts. desktop.* and branch.doc.* kinds are excluded, so an earlier edit or
         ' delete request never resolves as the receipt's creator.
-        Dim done As DataTable = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID FROM sila_web.Request WHERE Origin='desktop' AND OfflineDevice=@d AND OfflineRef=@r AND State IN('done','awaiting_approval') AND ISNULL(DocumentID,0)>0 AND Kind NOT LIKE 'desktop.%' AND Kind NOT LIKE 'branch.doc.%' ORDER BY ProcessedUtc DESC", "@d", Convert.ToString(row("OfflineDevice"), CultureInfo.InvariantCulture), "@r", facts.OriginRef)
+        Dim done As DataTable = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID FROM sila_web.Request WHERE Origin='desktop' AND OfflineDevice=@d AND OfflineRef=@r AND State IN('done','awaiting_approval') AND ISNULL(DocumentID,0)>0 AND Kind NOT LIKE 'desktop.%' AND Kind NOT LIKE 'branch.doc.%' ORDER BY ProcessedUtc DESC", "@d", Convert.ToString(row("OfflineDevice"), CultureInfo.InvariantCulture), "@r", facts.OriginRef)
         If done.Rows.Count = 0 Then Return 0
         ' The lowest IDNumber is taken when the receipt has several rows. No row or a null value
         ' yields 0.
-        Dim key As Object = SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) IDNumber FROM dbo.TblEsal WHERE EsalID=@d AND DocumentType=@s ORDER BY IDNumber", "@d", done.Rows(0)("DocumentID"), "@s", done.Rows(0)("SheetID"))
+        Dim key As Object = VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) IDNumber FROM dbo.TblEsal WHERE EsalID=@d AND DocumentType=@s ORDER BY IDNumber", "@d", done.Rows(0)("DocumentID"), "@s", done.Rows(0)("SheetID"))
         Return If(key Is Nothing OrElse IsDBNull(key), 0&, Convert.ToInt64(key, CultureInfo.InvariantCulture))
     End Function
 
@@ -103,7 +103,7 @@ Partial Public NotInheritable Class SilaWebRequests
             SilaInventoryAtomicOperations.AcquireInvoicePostingLock(c, tx)
             Dim key As Long = BranchDocReceiptKey(c, tx, row, facts)
             ' UPDLOCK and HOLDLOCK keep the receipt row fixed until the outer transaction ends.
-            Dim hit As DataTable = If(key > 0, SilaStoreRepository.Table(c, tx, "SELECT e.*,s.DocumentType AS FormType FROM dbo.TblEsal e WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblSheet s ON s.SheetID=e.DocumentType WHERE e.IDNumber=@k", "@k", key), Nothing)
+            Dim hit As DataTable = If(key > 0, VelratoStoreRepository.Table(c, tx, "SELECT e.*,s.DocumentType AS FormType FROM dbo.TblEsal e WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblSheet s ON s.SheetID=e.DocumentType WHERE e.IDNumber=@k", "@k", key), Nothing)
             ' A missing, duplicated or deleted row counts as gone.
             If hit Is Nothing OrElse hit.Rows.Count <> 1 OrElse NumberOf(hit.Rows(0), "Del") <> 0 Then
                 ' A delete of an already gone receipt succeeds with already_gone, so a repeated
@@ -150,7 +150,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Next
             Dim target As New DocTarget With {.SheetID = sheetId, .DocumentID = documentId, .Kind = 12, .Header = hr, .SheetRow = Sheet(c, tx, user, sheetId, 12), .QaidID = Convert.ToInt64(NumberOf(hr, "QaidID")), .SaveUser = Convert.ToInt64(NumberOf(hr, "SaveUser")), .ShiftID = Convert.ToInt64(NumberOf(hr, "ShiftID")), .Waiting = waiting, .DocumentNo = Convert.ToString(hr("DocumentNo"), CultureInfo.InvariantCulture)}
             ' Locks the journal rows. The count itself is not used.
-            If target.QaidID > 0 Then SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblQaid WITH(UPDLOCK,HOLDLOCK) WHERE QaidID=@q", "@q", target.QaidID)
+            If target.QaidID > 0 Then VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblQaid WITH(UPDLOCK,HOLDLOCK) WHERE QaidID=@q", "@q", target.QaidID)
             ' The savepoint lets a blocked or rejected change undo only this receipt's writes
             ' while the outer transaction stays usable.
             tx.Save(BranchDocSavePoint)
@@ -250,7 +250,7 @@ Partial Public NotInheritable Class SilaWebRequests
         TagReceipt(c, tx, t.SheetID, t.DocumentID, saved.QaidID, requestDims, Not def.IsEmpty)
         ' The new date goes to the receipt and its journal header. QaidDate is set through
         ' sp_executesql so the batch still compiles on databases without that column.
-        If newDateOf(row).HasValue Then SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET DocumentDate=@d WHERE EsalID=@e AND DocumentType=@s; UPDATE dbo.TblQaidNo SET DocumentDate=@d WHERE QaidID=@q; IF COL_LENGTH(N'dbo.TblQaidNo',N'QaidDate') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo.TblQaidNo SET QaidDate=@d WHERE QaidID=@q',N'@d date,@q bigint',@d=@d,@q=@q", "@d", newDateOf(row).Value, "@e", t.DocumentID, "@s", t.SheetID, "@q", saved.QaidID)
+        If newDateOf(row).HasValue Then VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET DocumentDate=@d WHERE EsalID=@e AND DocumentType=@s; UPDATE dbo.TblQaidNo SET DocumentDate=@d WHERE QaidID=@q; IF COL_LENGTH(N'dbo.TblQaidNo',N'QaidDate') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo.TblQaidNo SET QaidDate=@d WHERE QaidID=@q',N'@d date,@q bigint',@d=@d,@q=@q", "@d", newDateOf(row).Value, "@e", t.DocumentID, "@s", t.SheetID, "@q", saved.QaidID)
         ApplyReceiptCurrency(c, tx, dr, saved, Nothing)
         PreserveReceiptDraft(c, tx, t.SheetID, t.DocumentID, saved.QaidID, BaseCurrency(c, tx))
         BranchDocHistory(c, tx, user, t.SheetID, t.DocumentID, t.DocumentNo, Convert.ToString(t.SheetRow("SheetName"), CultureInfo.InvariantCulture), "تعديل إيصال", "تعديل")
@@ -275,7 +275,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Function BranchDocLinkedRows(ByVal c As SqlConnection, ByVal tx As SqlTransaction, ByVal receiptId As Long, ByVal sheetId As Long) As List(Of KeyValuePair(Of Long, Long))
         Dim rows As New List(Of KeyValuePair(Of Long, Long))
         If Not ObjectExists(c, tx, "dbo.TblEsalAndFatora") Then Return rows
-        For Each link As DataRow In SilaStoreRepository.Table(c, tx, "SELECT FatoraDocumentType, FatoraID FROM dbo.TblEsalAndFatora WITH(UPDLOCK,HOLDLOCK) WHERE EsalID=@e AND EsalDocumentType=@s ORDER BY IDNumber", "@e", receiptId, "@s", sheetId).Rows
+        For Each link As DataRow In VelratoStoreRepository.Table(c, tx, "SELECT FatoraDocumentType, FatoraID FROM dbo.TblEsalAndFatora WITH(UPDLOCK,HOLDLOCK) WHERE EsalID=@e AND EsalDocumentType=@s ORDER BY IDNumber", "@e", receiptId, "@s", sheetId).Rows
             rows.Add(New KeyValuePair(Of Long, Long)(Convert.ToInt64(NumberOf(link, "FatoraDocumentType")), Convert.ToInt64(NumberOf(link, "FatoraID"))))
         Next
         Return rows

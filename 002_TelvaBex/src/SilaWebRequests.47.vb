@@ -58,7 +58,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "driver_reservation.ref")
             ' the reservation is found by the (device, ref) stamped when its own
             ' request captured it
-            Dim scanned = SilaStoreRepository.Table(c, tx,
+            Dim scanned = VelratoStoreRepository.Table(c, tx,
                 "SELECT TOP(1) ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID" &
                 " FROM sila_web.Request" &
                 " WHERE Origin='desktop' AND OfflineDevice=@d AND OfflineRef=@r" &
@@ -163,7 +163,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If naqabaTreeId <= 0 OrElse baladyTreeId <= 0 OrElse (driverCost AndAlso Not driverIsWorker AndAlso driverTreeId <= 0) Then
             Throw New SilaWebRejection("WEB_ACCOUNT_REQUIRED", "sheet_id")
         End If
-        Dim discountRuleTree = Convert.ToInt64(Convert.ToDecimal(If(SilaStoreRepository.Scalar(c, tx,
+        Dim discountRuleTree = Convert.ToInt64(Convert.ToDecimal(If(VelratoStoreRepository.Scalar(c, tx,
             "SELECT TOP(1) ISNULL(TreeID_AlKhasmAlMasmoh,0) FROM dbo.TblTreeStatic"), 0),
             CultureInfo.InvariantCulture))
         If discount <> 0D Then
@@ -424,7 +424,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' refuses the request. Only a mode of exactly 1 passes, taken from the first settings row
         ' with ProgGroupNo 0 or null by IDNumber.
         Dim marbleMode As Object =
-            SilaStoreRepository.Scalar(c, tx, "IF COL_LENGTH(N'dbo.TblProgSetting',N'SystemEdit_Marble') IS NULL OR OBJECT_ID(N'dbo.TblMarbleDailyWage',N'U') IS NULL SELECT 0 ELSE EXEC sys.sp_executesql N'SELECT TOP(1) CONVERT(int,ISNULL(SystemEdit_Marble,0)) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber'")
+            VelratoStoreRepository.Scalar(c, tx, "IF COL_LENGTH(N'dbo.TblProgSetting',N'SystemEdit_Marble') IS NULL OR OBJECT_ID(N'dbo.TblMarbleDailyWage',N'U') IS NULL SELECT 0 ELSE EXEC sys.sp_executesql N'SELECT TOP(1) CONVERT(int,ISNULL(SystemEdit_Marble,0)) FROM dbo.TblProgSetting WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber'")
         If marbleMode Is Nothing OrElse IsDBNull(marbleMode) OrElse
             Convert.ToInt32(marbleMode, CultureInfo.InvariantCulture) <> 1 Then _
             Throw New SilaWebRejection(MarbleWageRefusedCode,
@@ -452,7 +452,7 @@ Partial Public NotInheritable Class SilaWebRequests
             .SourceID = sourceId, .TechnicianTreeID = technicianAccountId,
             .WorkDate = workDate.Value.Date, .DayCount = dayCount, .DayRate = dayRate, .Note = note}
         ' a blank journal sheet configuration refuses the whole request
-        Dim configured = SilaStoreRepository.Scalar(c, tx,
+        Dim configured = VelratoStoreRepository.Scalar(c, tx,
             "SELECT TOP(1) ISNULL(MarbleJournalSheetID,0) FROM dbo.TblProgSetting" &
             " WHERE ISNULL(ProgGroupNo,0)=0 ORDER BY IDNumber")
         Dim journalSheetId = If(configured Is Nothing OrElse IsDBNull(configured), 0,
@@ -473,7 +473,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' The wage is read back by its SourceID rather than taken from the save result. With the
         ' LEFT JOIN, a wage with no TblQaidNo row reads DocumentNo as empty and Waiting as 0, so
         ' it counts as posted. Any count other than one row refuses.
-        Dim accrualRows = SilaStoreRepository.Table(c, tx,
+        Dim accrualRows = VelratoStoreRepository.Table(c, tx,
             "SELECT w.JournalSheetID,w.JournalDocumentID,w.QaidID,ISNULL(q.DocumentNo,N'') DocumentNo," &
             "ISNULL(q.DocumentWait,0) Waiting FROM dbo.TblMarbleDailyWage w" &
             " LEFT JOIN dbo.TblQaidNo q ON q.QaidID=w.QaidID WHERE w.SourceID=@s", "@s", sourceId)

@@ -113,21 +113,21 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Waiting invoices plus waiting receipts plus waiting journal entries that do not belong
         ' to one of those invoices or receipts. For example, 2 invoices, 1 receipt and a journal
         ' entry for one of the invoices gives 3.
-        Dim anchored As Integer = Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, ShiftPendingCountSql, "@s", shiftId), CultureInfo.InvariantCulture)
+        Dim anchored As Integer = Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, ShiftPendingCountSql, "@s", shiftId), CultureInfo.InvariantCulture)
         If anchored > 0 Then reasons.Add(New SilaWebRejection(DesktopShiftWaitingDocsCode, anchored.ToString(CultureInfo.InvariantCulture)))
         If reasons.Count > 0 Then reasons.Insert(0, alreadyCounted) : Return DesktopShiftWaiting(c, tx, off, shiftId, reasons, review)
         Dim info As New List(Of SilaWebRejection)()
         Dim journalNos As New Dictionary(Of String, String)(StringComparer.Ordinal)
         ' A sent sheet must exist, be undeleted and have DocumentType 11. Otherwise it falls back
         ' like an unsent one.
-        If journalSheetId > 0 AndAlso Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblSheet WHERE SheetID=@s AND ISNULL(Del,0)<>1 AND DocumentType=11", "@s", journalSheetId), CultureInfo.InvariantCulture) <> 1 Then journalSheetId = 0
+        If journalSheetId > 0 AndAlso Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblSheet WHERE SheetID=@s AND ISNULL(Del,0)<>1 AND DocumentType=11", "@s", journalSheetId), CultureInfo.InvariantCulture) <> 1 Then journalSheetId = 0
         ' sent journal numbers are carried only for a sheet named by the envelope.
         Dim doImport As Boolean = (journalSheetId > 0)
         ' doImport is fixed before the fallback, so a fallback sheet never receives branch journal
         ' numbers. A result of 0 means no sheet was found or the LoanTo column is absent.
         If journalSheetId <= 0 Then
             ' fall back to the earliest sheet with an empty LoanTo, when that column exists.
-            Dim loanSheetReady As Object = SilaStoreRepository.Scalar(c, tx, "IF COL_LENGTH(N'dbo.TblSheet',N'LoanTo') IS NULL SELECT CONVERT(bigint,0) ELSE EXEC sys.sp_executesql N'SELECT ISNULL((SELECT TOP(1) SheetID FROM dbo.TblSheet WHERE Del<>1 AND DocumentType=11 AND LEN(LTRIM(RTRIM(ISNULL(LoanTo,N''''))))=0 ORDER BY SheetID),0)'")
+            Dim loanSheetReady As Object = VelratoStoreRepository.Scalar(c, tx, "IF COL_LENGTH(N'dbo.TblSheet',N'LoanTo') IS NULL SELECT CONVERT(bigint,0) ELSE EXEC sys.sp_executesql N'SELECT ISNULL((SELECT TOP(1) SheetID FROM dbo.TblSheet WHERE Del<>1 AND DocumentType=11 AND LEN(LTRIM(RTRIM(ISNULL(LoanTo,N''''))))=0 ORDER BY SheetID),0)'")
             If loanSheetReady IsNot Nothing AndAlso Not IsDBNull(loanSheetReady) Then _
                 journalSheetId = Convert.ToInt64(loanSheetReady, CultureInfo.InvariantCulture)
         End If
@@ -214,7 +214,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' closed it.
             Case SilaShiftCloseOutcome.AlreadyClosed
                 ' accepted only when the shift was closed by this user.
-                If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx,
+                If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx,
                     "SELECT COUNT(*) FROM dbo.TblUserShift WHERE ShiftID=@s AND ISNULL(ShiftStatus,0)<>0 AND ISNULL(EditUser,0)=@u",
                     "@s", shiftId, "@u", user.UserNo), CultureInfo.InvariantCulture) = 0 Then
                     Return DesktopShiftWaiting(c, tx, off, shiftId,
@@ -244,7 +244,7 @@ Partial Public NotInheritable Class SilaWebRequests
     ''' </summary>
     Private Shared Function FinishBranchClose(ByVal c As SqlConnection, ByVal tx As SqlTransaction, ByVal requestId As Guid, ByVal shiftId As Long, ByVal moment As DateTime, ByVal offline As OfflineCapture, ByVal review As DesktopReview, ByVal info As List(Of SilaWebRejection)) As Outcome
         ' shift, member and settlement times come only from the envelope moment.
-        SilaStoreRepository.Exec(c, tx, "UPDATE m SET LeaveDate=@d,LeaveTime=@t FROM dbo.TblUserShiftMember m JOIN dbo.TblUserShift s ON s.ShiftID=m.ShiftID WHERE m.ShiftID=@s AND ISNULL(m.MemberStatus,0)=1 AND ISNULL(s.ShiftStatus,0)<>0 AND m.LeaveDate=s.CloseDate AND ABS(DATEDIFF(second,m.LeaveTime,s.CloseTime))<=2;UPDATE n SET DocumentDate=@d FROM dbo.TblQaidNo n WHERE n.QaidID IN(SELECT SettlementQaidID FROM dbo.TblUserShiftAccountClose WHERE ShiftID=@s AND ISNULL(SettlementQaidID,0)<>0 UNION SELECT CashSettlementQaidID FROM dbo.TblUserShift WHERE ShiftID=@s AND ISNULL(CashSettlementQaidID,0)<>0 UNION SELECT BankSettlementQaidID FROM dbo.TblUserShift WHERE ShiftID=@s AND ISNULL(BankSettlementQaidID,0)<>0);UPDATE dbo.TblUserShift SET CloseDate=@d,CloseTime=@t WHERE ShiftID=@s AND ISNULL(ShiftStatus,0)<>0", "@d", moment.Date, "@t", moment.TimeOfDay, "@s", shiftId)
+        VelratoStoreRepository.Exec(c, tx, "UPDATE m SET LeaveDate=@d,LeaveTime=@t FROM dbo.TblUserShiftMember m JOIN dbo.TblUserShift s ON s.ShiftID=m.ShiftID WHERE m.ShiftID=@s AND ISNULL(m.MemberStatus,0)=1 AND ISNULL(s.ShiftStatus,0)<>0 AND m.LeaveDate=s.CloseDate AND ABS(DATEDIFF(second,m.LeaveTime,s.CloseTime))<=2;UPDATE n SET DocumentDate=@d FROM dbo.TblQaidNo n WHERE n.QaidID IN(SELECT SettlementQaidID FROM dbo.TblUserShiftAccountClose WHERE ShiftID=@s AND ISNULL(SettlementQaidID,0)<>0 UNION SELECT CashSettlementQaidID FROM dbo.TblUserShift WHERE ShiftID=@s AND ISNULL(CashSettlementQaidID,0)<>0 UNION SELECT BankSettlementQaidID FROM dbo.TblUserShift WHERE ShiftID=@s AND ISNULL(BankSettlementQaidID,0)<>0);UPDATE dbo.TblUserShift SET CloseDate=@d,CloseTime=@t WHERE ShiftID=@s AND ISNULL(ShiftStatus,0)<>0", "@d", moment.Date, "@t", moment.TimeOfDay, "@s", shiftId)
         FinishShiftAction(c, tx, requestId, shiftId)
         Dim result As Outcome = ShiftOutcome(c, tx, shiftId, "إقفال وردية من الفرع")
         ' On a repeat, info is empty, so only the review and the shift outcome are returned.

@@ -184,7 +184,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If m.Quantity <= 0D Then Throw New SilaWebRejection("WEB_QUANTITY_REQUIRED", path & "quantity")
             ' Exactly one row is expected: an undeleted item whose chosen unit has a positive
             ' factor. MaxFactor is read but not used below.
-            Dim rows As DataTable = SilaStoreRepository.Table(c, tx,
+            Dim rows As DataTable = VelratoStoreRepository.Table(c, tx,
                 "SELECT i.ItemName,ISNULL(i.ItemCost,0) ItemCost,ISNULL(i.ItemType,N'') ItemType,ISNULL(i.ItemHasSlahia,0) HasExpiry," &
                 "ISNULL(i.ItemStopHaraka,0) StopMovement,u.UnitKmia,(SELECT MAX(m.UnitKmia) FROM dbo.TblUnity m WHERE m.ItemID=i.ItemID) MaxFactor " &
                 "FROM dbo.TblItem i JOIN dbo.TblUnity u ON u.ItemID=i.ItemID WHERE i.ItemID=@i AND u.UnitID=@u AND ISNULL(i.Del,0)=0 AND u.UnitKmia>0",
@@ -245,7 +245,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                                       shift As Long, rawStore As Integer, costCenter As Integer,
                                                       currencyId As Integer, rate As Decimal, note As String,
                                                       mode As Integer, discount As Decimal) As Tuple(Of Long, String)
-        SilaStoreRepository.DemandWritable(c, tx)
+        VelratoStoreRepository.DemandWritable(c, tx)
         Dim table As String = Convert.ToString(sh("TblNoName"), CultureInfo.InvariantCulture).Trim()
         ' The table name comes from the sheet row and is concatenated into SQL text. Only names of
         ' the form Tbl plus letters, digits or underscores are accepted, and the table must have
@@ -258,13 +258,13 @@ Partial Public NotInheritable Class SilaWebRequests
         ' The application lock is owned by the transaction, so numbering for this sheet is
         ' serialized until commit or rollback. A wait over 20000 ms returns a negative code, and
         ' the THROW aborts the request rather than letting two documents share a number.
-        SilaStoreRepository.Exec(c, tx,
+        VelratoStoreRepository.Exec(c, tx,
             "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource=@res,@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=20000; IF @r<0 THROW 51420,'WEB_DOCUMENT_NUMBER_BUSY',1;",
             "@res", "Sila:WebDocNo:" & sheetId.ToString(CultureInfo.InvariantCulture))
         ' A row holding only SaveUser is inserted into the sheet's numbering table to get a new
         ' FatoraID identity. That value becomes the header key and is also passed to the
         ' document-number generator.
-        Dim invoice As Long = Convert.ToInt64(SilaStoreRepository.Scalar(c, tx,
+        Dim invoice As Long = Convert.ToInt64(VelratoStoreRepository.Scalar(c, tx,
             "DECLARE @ids TABLE(ID bigint); INSERT dbo.[" & table & "](SaveUser) OUTPUT inserted.FatoraID INTO @ids VALUES(@u); SELECT ID FROM @ids",
             "@u", user.UserNo), CultureInfo.InvariantCulture)
         Dim number As String = SilaInvoiceEntryService.GetNextDocumentNo(c, tx, sheetId, invoice)
@@ -294,7 +294,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Only keys that exist as columns of the target table are written, matched
         ' case-insensitively. Other keys are dropped without error, so the same dictionary works
         ' against schemas with fewer columns.
-        Dim columns As HashSet(Of String) = New HashSet(Of String)(SilaStoreRepository.Table(c, tx,
+        Dim columns As HashSet(Of String) = New HashSet(Of String)(VelratoStoreRepository.Table(c, tx,
             "SELECT name FROM sys.columns WHERE object_id=OBJECT_ID(@t)", "@t", "dbo." & table).
             Rows.Cast(Of DataRow)().Select(Function(r) Convert.ToString(r("name"), CultureInfo.InvariantCulture)), StringComparer.OrdinalIgnoreCase)
         Dim names As New List(Of String), params As New List(Of String), args As New List(Of Object)
@@ -305,7 +305,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 names.Add("[" & item.Key & "]") : params.Add(p) : args.Add(p) : args.Add(If(item.Value, DBNull.Value))
             End If
         Next
-        SilaStoreRepository.Exec(c, tx, "INSERT dbo.[" & table & "](" & String.Join(",", names) & ") VALUES(" & String.Join(",", params) & ")", args.ToArray())
+        VelratoStoreRepository.Exec(c, tx, "INSERT dbo.[" & table & "](" & String.Join(",", names) & ") VALUES(" & String.Join(",", params) & ")", args.ToArray())
     End Sub
 
 End Class

@@ -47,7 +47,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' Largest unit factor defined for the item, falling back to 1 so the MaxUnitKmia
             ' division never divides by zero. With base 30 and largest factor 12, MaxUnitKmia is
             ' 2.500.
-            Dim units = Convert.ToDecimal(SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(MAX(UnitKmia),1) FROM dbo.TblUnity WHERE ItemID=@i AND UnitKmia>0", "@i", raw.ItemId), CultureInfo.InvariantCulture)
+            Dim units = Convert.ToDecimal(VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(MAX(UnitKmia),1) FROM dbo.TblUnity WHERE ItemID=@i AND UnitKmia>0", "@i", raw.ItemId), CultureInfo.InvariantCulture)
             If units <= 0D Then units = 1D
             ' Cost is per base unit. Sar is the cost per entered unit, e.g. 4 × 12 = 48. Sum and
             ' CurrSar divide by rate, so a zero rate throws DivideByZeroException. An empty
@@ -64,7 +64,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 SilaManufacturingWebPosting.DocumentSnapshot(c, tx, fatoraId, sheetId))
             ' Reads the new raw row back as the highest non-output IDNumber on the document. This
             ' relies on the row just inserted in this transaction having the largest ID.
-            raw.IdNumber = Convert.ToInt64(SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(MAX(IDNumber),0) FROM dbo.TblFatoraHaraka WHERE FatoraID=@f AND DocumentType=@s AND ISNULL(IsEntajRow,0)<>1", "@f", fatoraId, "@s", sheetId), CultureInfo.InvariantCulture)
+            raw.IdNumber = Convert.ToInt64(VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(MAX(IDNumber),0) FROM dbo.TblFatoraHaraka WHERE FatoraID=@f AND DocumentType=@s AND ISNULL(IsEntajRow,0)<>1", "@f", fatoraId, "@s", sheetId), CultureInfo.InvariantCulture)
         Next
 
         If parts.Count > 0 Then
@@ -120,7 +120,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 ' A finished request is preferred over one awaiting approval, then the most
                 ' recently received. If nothing is found the source stays 0 and the link is
                 ' reported as missing rather than rejected.
-                Dim linked = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID FROM sila_web.Request WHERE Origin='desktop' AND OfflineDevice=@d AND OfflineRef=@r AND State IN('done','awaiting_approval') AND ISNULL(DocumentID,0)>0 AND Kind IN('sale.invoice','sale.return','purchase.invoice','purchase.return','sale.quotation','sale.supplyorder','purchase.quotation','purchase.order','stock.transfer','stock.issue','stock.receipt','stock.opening','manufacturing.create') ORDER BY CASE WHEN State='done' THEN 0 ELSE 1 END,ReceivedUtc DESC", "@d", device, "@r", sourceRef)
+                Dim linked = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID FROM sila_web.Request WHERE Origin='desktop' AND OfflineDevice=@d AND OfflineRef=@r AND State IN('done','awaiting_approval') AND ISNULL(DocumentID,0)>0 AND Kind IN('sale.invoice','sale.return','purchase.invoice','purchase.return','sale.quotation','sale.supplyorder','purchase.quotation','purchase.order','stock.transfer','stock.issue','stock.receipt','stock.opening','manufacturing.create') ORDER BY CASE WHEN State='done' THEN 0 ELSE 1 END,ReceivedUtc DESC", "@d", device, "@r", sourceRef)
                 If linked.Rows.Count = 1 Then
                     sourceSheet = CLng(NumberOf(linked.Rows(0), "SheetID"))
                     sourceDoc = CLng(NumberOf(linked.Rows(0), "DocumentID"))
@@ -137,7 +137,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 ' line or any item, and the lowest matching IDNumber on a non-deleted document
                 ' wins.
                 If lineId <= 0 AndAlso itemId <= 0 Then Throw New SilaWebRejection("WEB_ID_REQUIRED", prefix & "source_line_id")
-                Dim value = SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) h.IDNumber FROM dbo.TblFatoraHaraka h JOIN dbo.TblFatora f ON f.FatoraID=h.FatoraID AND f.DocumentType=h.DocumentType WHERE h.FatoraID=@f AND h.DocumentType=@s AND ISNULL(f.Del,0)=0 AND (@l=0 OR h.IDNumber=@l) AND (@i=0 OR h.ItemID=@i) ORDER BY h.IDNumber", "@f", sourceDoc, "@s", sourceSheet, "@l", lineId, "@i", itemId)
+                Dim value = VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) h.IDNumber FROM dbo.TblFatoraHaraka h JOIN dbo.TblFatora f ON f.FatoraID=h.FatoraID AND f.DocumentType=h.DocumentType WHERE h.FatoraID=@f AND h.DocumentType=@s AND ISNULL(f.Del,0)=0 AND (@l=0 OR h.IDNumber=@l) AND (@i=0 OR h.ItemID=@i) ORDER BY h.IDNumber", "@f", sourceDoc, "@s", sourceSheet, "@l", lineId, "@i", itemId)
                 If value IsNot Nothing AndAlso Not IsDBNull(value) Then rawLine = Convert.ToInt64(value, CultureInfo.InvariantCulture)
             End If
             ' Unresolved links do not fail the request. Each output is listed in missing once,
@@ -157,7 +157,7 @@ Partial Public NotInheritable Class SilaWebRequests
             For Each item In grouped
                 Dim parts = item.Key.Split("|"c).Select(Function(v) Long.Parse(v, CultureInfo.InvariantCulture)).ToArray()
                 ' Links are written uncommitted (IsCommitted 0).
-                SilaStoreRepository.Exec(c, tx, "INSERT dbo.TblManufacturingDemandLink(FatoraID,DocumentType,SourceDocumentType,SourceFatoraID,SourceMovementID,OutputLineID,Quantity,IsCommitted,Del) VALUES(@f,@s,@ss,@sf,@sm,@o,@q,0,0)",
+                VelratoStoreRepository.Exec(c, tx, "INSERT dbo.TblManufacturingDemandLink(FatoraID,DocumentType,SourceDocumentType,SourceFatoraID,SourceMovementID,OutputLineID,Quantity,IsCommitted,Del) VALUES(@f,@s,@ss,@sf,@sm,@o,@q,0,0)",
                                          "@f", fatoraId, "@s", sheetId, "@ss", parts(0), "@sf", parts(1), "@sm", parts(2), "@o", parts(3), "@q", item.Value)
             Next
         End Using
@@ -171,7 +171,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' Output serials are recorded as incoming stock and raw serials as outgoing.
             Dim increase = outputs.Contains(row)
             For Each serial In row.Serials
-                SilaStoreRepository.Exec(c, tx, "INSERT dbo.TblSerialNumber(ItemIDNumber,SerialItemID,DocumentType,FatoraID,SerialNumber,SerialKmiaShra,SerialKmiaPay) VALUES(@n,@i,@s,@f,@v,@in,@out)",
+                VelratoStoreRepository.Exec(c, tx, "INSERT dbo.TblSerialNumber(ItemIDNumber,SerialItemID,DocumentType,FatoraID,SerialNumber,SerialKmiaShra,SerialKmiaPay) VALUES(@n,@i,@s,@f,@v,@in,@out)",
                                          "@n", row.IdNumber, "@i", row.ItemId, "@s", sheetId, "@f", fatoraId, "@v", serial, "@in", If(increase, 1D, 0D), "@out", If(increase, 0D, 1D))
             Next
         Next
@@ -196,7 +196,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Uses its own connection outside any transaction, so it sees only committed results.
         Using cn As New SqlConnection(connectionString)
             cn.Open()
-            Dim result = Convert.ToString(SilaStoreRepository.Scalar(cn, Nothing, "EXEC sys.sp_executesql N'SELECT CONVERT(nvarchar(max),ResultJson) FROM sila_web.Request WHERE RequestID=@id',N'@id uniqueidentifier',@id=@id",
+            Dim result = Convert.ToString(VelratoStoreRepository.Scalar(cn, Nothing, "EXEC sys.sp_executesql N'SELECT CONVERT(nvarchar(max),ResultJson) FROM sila_web.Request WHERE RequestID=@id',N'@id uniqueidentifier',@id=@id",
                                                                      "@id", requestId), CultureInfo.InvariantCulture)
             Return ReviewHas(result, DesktopWaitsExpenseCode) OrElse ReviewHas(result, DesktopDemandLinkCode)
         End Using
@@ -234,7 +234,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     ' The lookup runs only when the ResultJson column exists. It finds desktop
                     ' manufacturing requests awaiting approval that are waiting on an expense
                     ' document this receipt belongs to.
-                    Dim receipts = SilaStoreRepository.Table(cn, Nothing, "IF COL_LENGTH(N'sila_web.Request',N'ResultJson') IS NOT NULL EXEC sys.sp_executesql N'SELECT r.RequestID FROM sila_web.Request r JOIN dbo.TblEsal e ON e.FatoraMasrofID=r.DocumentID AND e.FatoraType=r.SheetID WHERE e.EsalID=@e AND e.DocumentType=@s AND r.Kind=''manufacturing.create'' AND r.State=''awaiting_approval'' AND r.Origin=''desktop'' AND r.ResultJson LIKE ''%WEB_DESKTOP_WAITS_EXPENSE%''',N'@e bigint,@s bigint',@e=@e,@s=@s",
+                    Dim receipts = VelratoStoreRepository.Table(cn, Nothing, "IF COL_LENGTH(N'sila_web.Request',N'ResultJson') IS NOT NULL EXEC sys.sp_executesql N'SELECT r.RequestID FROM sila_web.Request r JOIN dbo.TblEsal e ON e.FatoraMasrofID=r.DocumentID AND e.FatoraType=r.SheetID WHERE e.EsalID=@e AND e.DocumentType=@s AND r.Kind=''manufacturing.create'' AND r.State=''awaiting_approval'' AND r.Origin=''desktop'' AND r.ResultJson LIKE ''%WEB_DESKTOP_WAITS_EXPENSE%''',N'@e bigint,@s bigint',@e=@e,@s=@s",
                                                              "@e", outcome.DocumentID, "@s", outcome.SheetID)
                     holders.AddRange(receipts.Rows.Cast(Of DataRow)().Select(Function(r) CType(r("RequestID"), Guid)))
                 End Using

@@ -15,7 +15,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Using c As New SqlClient.SqlConnection(connectionString)
             c.Open()
             Using tx As SqlClient.SqlTransaction = c.BeginTransaction(IsolationLevel.ReadCommitted)
-                result = SilaStoreRepository.Table(c, tx,
+                result = VelratoStoreRepository.Table(c, tx,
                     "SELECT * FROM sila_web.Request WITH(UPDLOCK,ROWLOCK) WHERE RequestID=@id AND State='awaiting_approval'",
                     "@id", requestId)
                 ' Commit even on a miss so the update lock is released before returning.
@@ -52,14 +52,14 @@ Partial Public NotInheritable Class SilaWebRequests
                         FirstOrDefault(), "offline"), "offline")
                 ' The update repeats the state condition, so it changes nothing if the row has
                 ' left awaiting_approval.
-                SilaStoreRepository.Exec(c, tx,
+                VelratoStoreRepository.Exec(c, tx,
                     "EXEC sys.sp_executesql N'UPDATE sila_web.Request SET ResultCode=@r,ResultJson=@j " &
                     "WHERE RequestID=@id AND State=''awaiting_approval''',N'@r varchar(60),@j nvarchar(max),@id uniqueidentifier',@r=@r,@j=@j,@id=@id",
                     "@r", resultCode, "@j", outcome.ToString(Formatting.None), "@id", requestId)
                 tx.Commit()
             End Using
             ' This reads again after the commit, so approval sees the rewritten ResultJson.
-            result = SilaStoreRepository.Table(c, Nothing,
+            result = VelratoStoreRepository.Table(c, Nothing,
                 "SELECT * FROM sila_web.Request WHERE RequestID=@id", "@id", requestId)
         End Using
         If result.Rows.Count = 1 Then
@@ -84,7 +84,7 @@ Partial Public NotInheritable Class SilaWebRequests
            Not refText.EndsWith("-" & device, StringComparison.Ordinal) Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", field)
         ' If several requests share the reference, the most settled state wins: done, then
         ' awaiting_approval, then pending or processing. Ties go to the newest ReceivedUtc.
-        Dim r = SilaStoreRepository.Table(c, tx,
+        Dim r = VelratoStoreRepository.Table(c, tx,
             "SELECT TOP(1) State,ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID,Payload " &
             "FROM sila_web.Request WHERE Origin='desktop' AND OfflineDevice=@d AND OfflineRef=@r " &
             "AND Kind IN(" & kindsSql & ") ORDER BY CASE State WHEN 'done' THEN 0 WHEN 'awaiting_approval' THEN 1 " &
@@ -262,7 +262,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Dim item = TryCast(bodyLines(line), JObject)
             If item IsNot Nothing AndAlso item("line_id") IsNot Nothing AndAlso CStr(item("line_id")) = lineId Then index = line : Exit For
         Next
-        Dim ids = SilaStoreRepository.Table(c, tx,
+        Dim ids = VelratoStoreRepository.Table(c, tx,
             "SELECT IDNumber FROM dbo.TblFatoraHaraka WHERE DocumentType=@s AND FatoraID=@f ORDER BY IDNumber",
             "@s", sheet, "@f", doc)
         ' The stored line count must equal the payload line count, or the position would point at
@@ -278,7 +278,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If pending IsNot Nothing AndAlso pending.Family = LockFamilyInvoice AndAlso result IsNot Nothing AndAlso
            result.FatoraID > 0 Then
             If pending.HeaderWorkOrder > 0 Then
-                SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET GarmetraAmalID=@w WHERE FatoraID=@f AND " &
+                VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET GarmetraAmalID=@w WHERE FatoraID=@f AND " &
                     "DocumentType=@s", "@w", pending.HeaderWorkOrder, "@f", result.FatoraID, "@s", result.DocumentType)
             End If
             ' LinksRecorded makes links get written once per pending set, even if this is called

@@ -40,29 +40,29 @@ Partial Public NotInheritable Class SilaWebRequests
                 If pending.HeaderWorkOrder > 0 Then
                     ' Tags both the receipt and its journal entry with the header work order. The
                     ' join skips receipts whose QaidID is null or zero.
-                    SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET GarmetraAmalID=@w WHERE EsalID=@e AND DocumentType=@s; UPDATE q SET q.GarmetraAmalID=@w FROM dbo.TblQaid q JOIN dbo.TblEsal e ON e.QaidID=q.QaidID AND e.EsalID=@e AND e.DocumentType=@s WHERE ISNULL(e.QaidID,0)>0", New Object() {"@w", pending.HeaderWorkOrder, "@e", result.DocumentID, "@s", result.SheetID})
+                    VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET GarmetraAmalID=@w WHERE EsalID=@e AND DocumentType=@s; UPDATE q SET q.GarmetraAmalID=@w FROM dbo.TblQaid q JOIN dbo.TblEsal e ON e.QaidID=q.QaidID AND e.EsalID=@e AND e.DocumentType=@s WHERE ISNULL(e.QaidID,0)>0", New Object() {"@w", pending.HeaderWorkOrder, "@e", result.DocumentID, "@s", result.SheetID})
                 End If
             Case "journal"
                 ' The newest journal for this sheet and document wins. When none exists the result
                 ' is 0, and nothing below runs.
-                Dim qaidID As Long = CLng(If(SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) QaidID FROM dbo.TblQaidNo WHERE DocumentType=@s AND DocumentID=@d ORDER BY QaidID DESC", New Object() {"@s", result.SheetID, "@d", result.DocumentID}), 0L))
+                Dim qaidID As Long = CLng(If(VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) QaidID FROM dbo.TblQaidNo WHERE DocumentType=@s AND DocumentID=@d ORDER BY QaidID DESC", New Object() {"@s", result.SheetID, "@d", result.DocumentID}), 0L))
                 If qaidID > 0 Then
                     If pending.LineWorkOrders.Count > 0 Then
                         ' Non-deleted lines in display order. LineWorkOrders keys are zero-based
                         ' positions into this list.
-                        Dim journalLines As DataTable = SilaStoreRepository.Table(c, tx, "SELECT IDNumber FROM dbo.TblQaid WHERE QaidID=@q AND ISNULL(Del,0)=0 ORDER BY ISNULL(SilaLineOrder,0),IDNumber", New Object() {"@q", qaidID})
+                        Dim journalLines As DataTable = VelratoStoreRepository.Table(c, tx, "SELECT IDNumber FROM dbo.TblQaid WHERE QaidID=@q AND ISNULL(Del,0)=0 ORDER BY ISNULL(SilaLineOrder,0),IDNumber", New Object() {"@q", qaidID})
                         For Each line As KeyValuePair(Of Integer, Long) In pending.LineWorkOrders
                             ' Keys past the end are dropped. With 3 journal lines, keys 0 to 2
                             ' apply and key 3 is ignored.
                             If line.Key < journalLines.Rows.Count Then
-                                SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaid SET GarmetraAmalID=@w WHERE IDNumber=@i", New Object() {"@w", line.Value, "@i", Convert.ToInt64(NumberOf(journalLines.Rows(line.Key), "IDNumber"))})
+                                VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaid SET GarmetraAmalID=@w WHERE IDNumber=@i", New Object() {"@w", line.Value, "@i", Convert.ToInt64(NumberOf(journalLines.Rows(line.Key), "IDNumber"))})
                             End If
                         Next
                     End If
                     If pending.RoleWorkOrder > 0 Then
                         ' "cost" sets the cost journal column, and any other role sets the close
                         ' journal column.
-                        SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblGarmetraAmal SET " & If(pending.Role = "cost", "QaidID_GarmetraAmalCost", "QaidID_GarmetraAmalClose") & "=@q WHERE GarmetraAmalID=@w AND DocumentType=7777 AND ISNULL(Del,0)<>1", New Object() {"@q", qaidID, "@w", pending.RoleWorkOrder})
+                        VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblGarmetraAmal SET " & If(pending.Role = "cost", "QaidID_GarmetraAmalCost", "QaidID_GarmetraAmalClose") & "=@q WHERE GarmetraAmalID=@w AND DocumentType=7777 AND ISNULL(Del,0)<>1", New Object() {"@q", qaidID, "@w", pending.RoleWorkOrder})
                     End If
                 End If
         End Select
@@ -200,7 +200,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If saved.NumberUsed Then reasons.Add(New SilaWebRejection(DesktopNumberUsedCode, "offline.document_no"))
             ' Classification is applied only once a work order ID exists.
             If user.RequestedClassification.HasValue AndAlso saved.WorkOrderId > 0 Then
-                SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblGarmetraAmal SET DocumentClassification=@level WHERE GarmetraAmalID=@w AND DocumentType=7777;", New Object() {"@level", CByte(user.RequestedClassification.Value), "@w", saved.WorkOrderId})
+                VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblGarmetraAmal SET DocumentClassification=@level WHERE GarmetraAmalID=@w AND DocumentType=7777;", New Object() {"@level", CByte(user.RequestedClassification.Value), "@w", saved.WorkOrderId})
             End If
         Else
             Dim workOrderID = DesktopWorkOrderOf(c, tx, device, body, String.Empty)
@@ -220,7 +220,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If saved.Conflicts.Count > 0 Then reasons.Add(New SilaWebRejection(DesktopWorkOrderChangedCode, String.Join("، ", saved.Conflicts)))
         End If
         TakeDesktopLaneReasons(reasons)
-        Dim workOrderName = Convert.ToString(SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(CONVERT(nvarchar(400),GarmetraAmalName),N'') FROM dbo.TblGarmetraAmal WHERE GarmetraAmalID=@w ORDER BY IDNumber DESC", New Object() {"@w", saved.WorkOrderId}), CultureInfo.InvariantCulture)
+        Dim workOrderName = Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(CONVERT(nvarchar(400),GarmetraAmalName),N'') FROM dbo.TblGarmetraAmal WHERE GarmetraAmalID=@w ORDER BY IDNumber DESC", New Object() {"@w", saved.WorkOrderId}), CultureInfo.InvariantCulture)
         ' Posted only when no reason was collected, whether from a used number, conflicts or the
         ' lane.
         Dim result As New Outcome With {.SheetID = 7777, .DocumentID = saved.WorkOrderId, .DocumentNo = saved.DocumentNo, .Posted = reasons.Count = 0, .HistoryText = If(create, "إضافة أمر عمل", "تعديل أمر عمل"), .HistoryWasf = If(create, "إضافة", "تعديل بيانات") & " أمر العمل [ " & saved.WorkOrderId.ToString(CultureInfo.InvariantCulture) & " - " & workOrderName.Trim() & " ] من الفرع"}
@@ -235,12 +235,12 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Function BatchApproveWorkOrder(ByVal c As SqlConnection, ByVal tx As SqlTransaction, ByVal documentId As Integer) As SilaWebRequests.Outcome
         ' UPDLOCK holds this work order's row until the transaction ends, so concurrent approvals
         ' of the same order run one after another.
-        Dim current = Convert.ToString(SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(CONVERT(nvarchar(60),DocumentNo),N'') FROM dbo.TblGarmetraAmal WITH(UPDLOCK) WHERE GarmetraAmalID=@w AND DocumentType=7777 AND ISNULL(Del,0)<>1 ORDER BY IDNumber DESC", New Object() {"@w", documentId}), CultureInfo.InvariantCulture)
+        Dim current = Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(CONVERT(nvarchar(60),DocumentNo),N'') FROM dbo.TblGarmetraAmal WITH(UPDLOCK) WHERE GarmetraAmalID=@w AND DocumentType=7777 AND ISNULL(Del,0)<>1 ORDER BY IDNumber DESC", New Object() {"@w", documentId}), CultureInfo.InvariantCulture)
         If current Is Nothing Then Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
         Dim number = current.Trim()
         If SilaWorkOrderCardService.NumberUsed(c, tx, number, documentId) Then
             number = SilaWorkOrderCardService.NextNumber(c, tx, documentId)
-            SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblGarmetraAmal SET DocumentNo=@n WHERE GarmetraAmalID=@w AND DocumentType=7777", New Object() {"@n", number, "@w", documentId})
+            VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblGarmetraAmal SET DocumentNo=@n WHERE GarmetraAmalID=@w AND DocumentType=7777", New Object() {"@n", number, "@w", documentId})
         End If
         Return New Outcome With {.SheetID = 7777, .DocumentID = documentId, .DocumentNo = number, .Posted = True, .State = "done"}
     End Function
@@ -264,7 +264,7 @@ Partial Public NotInheritable Class SilaWebRequests
             sheetID = Id(body, "sheet_id", "sheet_id", True)
             documentID = Id(body, "document_id", "document_id", True)
         End If
-        Dim order = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(DocumentWait,0) Wait,ISNULL(CONVERT(nvarchar(60),DocumentNo),N'') DocumentNo FROM dbo.TblFatora WHERE DocumentType=@s AND FatoraID=@d AND ISNULL(Del,0)<>1", New Object() {"@s", sheetID, "@d", documentID})
+        Dim order = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(DocumentWait,0) Wait,ISNULL(CONVERT(nvarchar(60),DocumentNo),N'') DocumentNo FROM dbo.TblFatora WHERE DocumentType=@s AND FatoraID=@d AND ISNULL(Del,0)<>1", New Object() {"@s", sheetID, "@d", documentID})
         If order.Rows.Count = 0 Then Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "order_ref")
         ' An order still waiting on an offline document may not change state from a device.
         If NumberOf(order.Rows(0), "Wait") = 1D Then Throw New SilaWebRejection(OfflineDependencyCode, "order_ref")

@@ -21,7 +21,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim order_desktop_id As String = Nothing
         DesktopRefDocument(c, tx, capture.Device, Text(body, "order_ref", 40, "order_ref"), DesktopOrderKindsSql, "order_ref", sheet, order_id, order_desktop_id)
 
-        Dim order = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(DocumentWait,0) Wait,ISNULL(CONVERT(nvarchar(60),DocumentNo),N'') DocumentNo FROM dbo.TblFatora WHERE DocumentType=@s AND FatoraID=@d AND ISNULL(Del,0)<>1", "@s", sheet, "@d", order_id)
+        Dim order = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) ISNULL(DocumentWait,0) Wait,ISNULL(CONVERT(nvarchar(60),DocumentNo),N'') DocumentNo FROM dbo.TblFatora WHERE DocumentType=@s AND FatoraID=@d AND ISNULL(Del,0)<>1", "@s", sheet, "@d", order_id)
 
         If order.Rows.Count = 0 Then Throw New SilaWebRejection("WEB_DOCUMENT_CHANGED", "order_ref")
         ' A waiting order is rejected as an offline dependency.
@@ -244,14 +244,14 @@ Partial Public NotInheritable Class SilaWebRequests
             ' تظهر التغيير وتصلح المستند ثم تحفظه وتعتمده وتقيّده من الاعتماد
             ' المعتمد. وإلا استحال تصحيح المصدرية أو ترقيم غير المستعمل أبداً.
             Dim journal_changed As New List(Of String)()
-            Dim expense_account = Convert.ToInt64(If(SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(TreeID_Moratabat,0) FROM dbo.TblTreeStatic"), CObj(0L)), CultureInfo.InvariantCulture)
+            Dim expense_account = Convert.ToInt64(If(VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(TreeID_Moratabat,0) FROM dbo.TblTreeStatic"), CObj(0L)), CultureInfo.InvariantCulture)
             ' A missing or zero configured expense account counts as changed, as does any mismatch
             ' with the branch's value.
             If expense_account <= 0 OrElse expense_account <> OwnedLong(body, "expense_account_id", "expense_account_id") Then journal_changed.Add(PayrollExpenseCaption)
             If Not JournalBookAllowed(sheet) Then journal_changed.Add(JournalBookCaption)
             If journal_changed.Count > 0 Then number_reasons.Add(New SilaWebRejection(DesktopJournalChangedCode, String.Join("، ", journal_changed)))
 
-            Dim current_run_status = If(own_run > 0, Convert.ToString(SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(RunStatus,N'') FROM dbo.TblPayrollRun WHERE PayrollRunID=@r", "@r", own_run), Globalization.CultureInfo.InvariantCulture).Trim(), "")
+            Dim current_run_status = If(own_run > 0, Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(RunStatus,N'') FROM dbo.TblPayrollRun WHERE PayrollRunID=@r", "@r", own_run), Globalization.CultureInfo.InvariantCulture).Trim(), "")
             ' Saving happens only for a new run or one still in Draft. A run already reviewed or
             ' posted keeps its stored lines.
             If own_run <= 0 OrElse String.Equals(current_run_status, "Draft", StringComparison.OrdinalIgnoreCase) Then
@@ -273,12 +273,12 @@ Partial Public NotInheritable Class SilaWebRequests
                 ' RunNo differs.
                 Using resolve_run_no As New SqlConnection(connectionString)
                     resolve_run_no.Open()
-                    SilaStoreRepository.Exec(resolve_run_no, Nothing, "UPDATE dbo.TblPayrollRun SET RunNo=@n WHERE PayrollRunID=@r AND ISNULL(RunNo,N'')<>@n", "@n", run_no, "@r", own_run)
+                    VelratoStoreRepository.Exec(resolve_run_no, Nothing, "UPDATE dbo.TblPayrollRun SET RunNo=@n WHERE PayrollRunID=@r AND ISNULL(RunNo,N'')<>@n", "@n", run_no, "@r", own_run)
                 End Using
             End If
 
             ' التسلسل: المكتب يراجع ويعتمد ثم يرحّل بحصرية. الترحيل لا يضغط مستنداً مسودة
-            Dim run_status = Convert.ToString(SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(RunStatus,N'') FROM dbo.TblPayrollRun WHERE PayrollRunID=@r", "@r", own_run), Globalization.CultureInfo.InvariantCulture).Trim()
+            Dim run_status = Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(RunStatus,N'') FROM dbo.TblPayrollRun WHERE PayrollRunID=@r", "@r", own_run), Globalization.CultureInfo.InvariantCulture).Trim()
             ' Approval runs only from Draft. After it succeeds the status is taken as Reviewed
             ' without being read again.
             If String.Equals(run_status, "Draft", StringComparison.OrdinalIgnoreCase) Then
@@ -304,7 +304,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
         FinishPayrollAction(c, tx, location_ref, own_run)
         ' QaidID is read back after posting. A null value gives 0.
-        Dim journal_header = Convert.ToInt64(If(SilaStoreRepository.Scalar(c, tx, "SELECT ISNULL(QaidID,0) FROM dbo.TblPayrollRun WHERE PayrollRunID=@r", "@r", own_run), CObj(0L)), CultureInfo.InvariantCulture)
+        Dim journal_header = Convert.ToInt64(If(VelratoStoreRepository.Scalar(c, tx, "SELECT ISNULL(QaidID,0) FROM dbo.TblPayrollRun WHERE PayrollRunID=@r", "@r", own_run), CObj(0L)), CultureInfo.InvariantCulture)
         Dim accepted As New Outcome With {.SheetID = 0, .DocumentID = own_run, .DocumentNo = run_no, .QaidID = journal_header, .Posted = True, .NoSideEffects = True, .HistoryText = "كشف مرتبات من الفرع"}
         CompleteOffline(c, tx, offline, "TblPayrollRun", "PayrollRunID", own_run, 0, New List(Of SilaWebRejection)(), accepted, DesktopReviewJson(review))
         Return accepted
@@ -321,7 +321,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' Overlap is other-run start <= request end and other-run end >= request start. For
         ' example, a Jan 1–31 run overlaps a Jan 15–Feb 14 request. Draft, Reviewed and Posted
         ' runs all count.
-        Dim paid = SilaStoreRepository.Table(c, tx,
+        Dim paid = VelratoStoreRepository.Table(c, tx,
             "SELECT DISTINCT l.TreeID FROM dbo.TblPayrollLine l JOIN dbo.TblPayrollRun r ON r.PayrollRunID=l.PayrollRunID " &
             "WHERE ISNULL(l.Del,0)<>1 AND ISNULL(r.Del,0)<>1 AND ISNULL(r.RunStatus,N'') IN (N'Draft',N'Reviewed',N'Posted') " &
             "AND r.PeriodStart<=@e AND r.PeriodEnd>=@s AND r.PayrollRunID<>@own AND l.TreeID IN (" & String.Join(",", trees.Select(Function(x) x.ToString(CultureInfo.InvariantCulture))) & ")",

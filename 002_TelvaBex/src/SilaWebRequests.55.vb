@@ -13,13 +13,13 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Function PayrollResumedRun(c As SqlConnection, tx As SqlTransaction,
                                              requestId As Guid, userNo As Long,
                                              periodStart As Date, periodEnd As Date) As Long
-        Dim found As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim found As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT PayrollRunID,BaseRunID FROM sila_web.PayrollAction WHERE RequestID=@r",
             "@r", requestId)
         If found.Rows.Count = 0 Then Return 0
         Dim runId As Long = Convert.ToInt64(found.Rows(0)("PayrollRunID"), CultureInfo.InvariantCulture)
         If runId <= 0 Then
-            Dim idFound = SilaStoreRepository.Scalar(c, tx,
+            Dim idFound = VelratoStoreRepository.Scalar(c, tx,
                 "SELECT TOP(1) PayrollRunID FROM dbo.TblPayrollRun WHERE PayrollRunID>@b AND SaveUser=@u AND PeriodStart=@s AND PeriodEnd=@e AND ISNULL(Del,0)<>1 ORDER BY PayrollRunID",
                 "@b", Convert.ToInt64(found.Rows(0)("BaseRunID"), CultureInfo.InvariantCulture), "@u", userNo, "@s", periodStart.Date, "@e", periodEnd.Date)
             runId = If(idFound Is Nothing OrElse IsDBNull(idFound), 0L, Convert.ToInt64(idFound, CultureInfo.InvariantCulture))
@@ -42,7 +42,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Sub MarkPayrollAction(connectionString As String, requestId As Guid, userNo As Long)
         Using c As New SqlConnection(connectionString)
             c.Open()
-            SilaStoreRepository.Exec(c, Nothing,
+            VelratoStoreRepository.Exec(c, Nothing,
                 "IF NOT EXISTS(SELECT 1 FROM sila_web.PayrollAction WHERE RequestID=@r) INSERT sila_web.PayrollAction(RequestID,UserNo,PayrollRunID,BaseRunID) SELECT @r,@u,0,ISNULL(MAX(PayrollRunID),0) FROM dbo.TblPayrollRun",
                 "@r", requestId, "@u", userNo)
         End Using
@@ -51,7 +51,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Sub NotePayrollAction(connectionString As String, requestId As Guid, runId As Long)
         Using c As New SqlConnection(connectionString)
             c.Open()
-            SilaStoreRepository.Exec(c, Nothing,
+            VelratoStoreRepository.Exec(c, Nothing,
                 "UPDATE sila_web.PayrollAction SET PayrollRunID=@p WHERE RequestID=@r",
                 "@p", runId, "@r", requestId)
         End Using
@@ -59,7 +59,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
     Private Shared Sub FinishPayrollAction(c As SqlConnection, tx As SqlTransaction,
                                            requestId As Guid, runId As Long)
-        SilaStoreRepository.Exec(c, tx,
+        VelratoStoreRepository.Exec(c, tx,
             "UPDATE sila_web.PayrollAction SET State='done',PayrollRunID=@p,DoneUtc=SYSUTCDATETIME() WHERE RequestID=@r",
             "@p", runId, "@r", requestId)
     End Sub
@@ -97,7 +97,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' check below would reject it.
         Dim resumedId As Long = AssetResumedMovement(c, tx, requestId, assetId, movementType)
         If resumedId > 0 Then Return AssetDone(c, tx, offline, review, requestId, resumedId, sale)
-        Dim asset As DataTable = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) * FROM dbo.TblFixedAsset WHERE FixedAssetID=@a", "@a", assetId)
+        Dim asset As DataTable = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) * FROM dbo.TblFixedAsset WHERE FixedAssetID=@a", "@a", assetId)
         ' A missing or deleted asset is reported as changed, not as not found.
         If asset.Rows.Count = 0 OrElse NumberOf(asset.Rows(0), "Del") <> 0D Then Throw New SilaWebRejection("WEB_DOCUMENT_CHANGED", "asset_id")
         Dim current As DataRow = asset.Rows(0)
@@ -182,10 +182,10 @@ Partial Public NotInheritable Class SilaWebRequests
                                      review As DesktopReview, requestId As Guid,
                                      movementId As Long, sale As Boolean) As Outcome
         ' Storing the id lets later retries return at the id > 0 check without searching again.
-        SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.AssetAction SET State='done',MovementID=@m,DoneUtc=SYSUTCDATETIME() WHERE RequestID=@r", "@m", movementId, "@r", requestId)
+        VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.AssetAction SET State='done',MovementID=@m,DoneUtc=SYSUTCDATETIME() WHERE RequestID=@r", "@m", movementId, "@r", requestId)
         ' The LEFT JOIN gives QaidID 0 and an empty DocumentNo when the movement has no journal
         ' entry.
-        Dim qaid As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim qaid As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT ISNULL(m.QaidID,0) QaidID,ISNULL(q.DocumentNo,N'') DocumentNo FROM dbo.TblFixedAssetMovement m LEFT JOIN dbo.TblQaidNo q ON q.QaidID=m.QaidID WHERE m.MovementID=@m",
             "@m", movementId)
         Dim done As New Outcome() With {.SheetID = 0L, .DocumentID = movementId, .Posted = True, .NoSideEffects = True,
@@ -198,14 +198,14 @@ Partial Public NotInheritable Class SilaWebRequests
 
     Private Shared Function AssetResumedMovement(c As SqlConnection, tx As SqlTransaction, requestId As Guid,
                                                 assetId As Long, movementType As String) As Long
-        Dim found As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim found As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT MovementID,BaseMovementID FROM sila_web.AssetAction WHERE RequestID=@r", "@r", requestId)
         If found.Rows.Count = 0 Then Return 0
         Dim id As Long = Convert.ToInt64(found.Rows(0)("MovementID"), CultureInfo.InvariantCulture)
         If id > 0 Then Return id
         ' This takes the highest matching id (DESC), unlike the payroll lookup, which takes the
         ' lowest.
-        Dim idFound = SilaStoreRepository.Scalar(c, tx,
+        Dim idFound = VelratoStoreRepository.Scalar(c, tx,
             "SELECT TOP(1) MovementID FROM dbo.TblFixedAssetMovement WHERE MovementID>@b AND FixedAssetID=@a AND MovementType=@t AND ISNULL(Del,0)<>1 ORDER BY MovementID DESC",
             "@b", Convert.ToInt64(found.Rows(0)("BaseMovementID"), CultureInfo.InvariantCulture), "@a", assetId, "@t", movementType)
         Return If(idFound Is Nothing OrElse IsDBNull(idFound), 0L, Convert.ToInt64(idFound, CultureInfo.InvariantCulture))
@@ -215,7 +215,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                       assetId As Long, movementType As String)
         Using c As New SqlConnection(connectionString)
             c.Open()
-            SilaStoreRepository.Exec(c, Nothing,
+            VelratoStoreRepository.Exec(c, Nothing,
                 "IF NOT EXISTS(SELECT 1 FROM sila_web.AssetAction WHERE RequestID=@r) INSERT sila_web.AssetAction(RequestID,UserNo,FixedAssetID,MovementType,BaseMovementID) SELECT @r,@u,@a,@t,ISNULL(MAX(MovementID),0) FROM dbo.TblFixedAssetMovement",
                 "@r", requestId, "@u", userNo, "@a", assetId, "@t", movementType)
         End Using

@@ -47,13 +47,13 @@ Partial Public NotInheritable Class SilaWebRequests
             ' device code. For example "1234-07" is accepted only from device "07".
             If dev = "" OrElse Not System.Text.RegularExpressions.Regex.IsMatch(ref, "^[0-9]{1,30}-[0-9]{2,3}$") OrElse Not ref.EndsWith("-" & dev, StringComparison.Ordinal) Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", path & refName)
 
-            Dim own = SilaStoreRepository.Table(c, tx, DesktopLinkRefSql, "@d", dev, "@r", ref)
+            Dim own = VelratoStoreRepository.Table(c, tx, DesktopLinkRefSql, "@d", dev, "@r", ref)
 
             If own.Rows.Count = 0 Then
                 ' When no request row exists, the reference may already sit on a stored
                 ' invoice. COL_LENGTH keeps the query from naming a column the table lacks.
                 ' Zero or several matches are both treated as an unresolved dependency.
-                Dim promoted = SilaStoreRepository.Table(c, tx, "IF COL_LENGTH(N'dbo.TblFatora',N'OfflineRef') IS NOT NULL EXEC sys.sp_executesql N'SELECT TOP(1) DocumentType SheetID,FatoraID DocumentID FROM dbo.TblFatora WHERE OfflineRef=@r AND ISNULL(Del,0)=0 ORDER BY FatoraID',N'@r nvarchar(40)',@r=@r", "@r", ref)
+                Dim promoted = VelratoStoreRepository.Table(c, tx, "IF COL_LENGTH(N'dbo.TblFatora',N'OfflineRef') IS NOT NULL EXEC sys.sp_executesql N'SELECT TOP(1) DocumentType SheetID,FatoraID DocumentID FROM dbo.TblFatora WHERE OfflineRef=@r AND ISNULL(Del,0)=0 ORDER BY FatoraID',N'@r nvarchar(40)',@r=@r", "@r", ref)
                 If promoted.Rows.Count <> 1 Then Throw New SilaWebRejection(OfflineDependencyCode, path & refName)
                 docSheet = CLng(NumberOf(promoted.Rows(0), "SheetID")) : docId = CLng(NumberOf(promoted.Rows(0), "DocumentID"))
 
@@ -79,7 +79,7 @@ Partial Public NotInheritable Class SilaWebRequests
         End If
 
         If docSheet > 0 AndAlso docId > 0 Then
-            Dim row = SilaStoreRepository.Table(c, tx, "SELECT ISNULL(f.DocumentWait,0) Waiting " &
+            Dim row = VelratoStoreRepository.Table(c, tx, "SELECT ISNULL(f.DocumentWait,0) Waiting " &
                 "FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType " &
                 "WHERE f.FatoraID=@f AND f.DocumentType=@s AND ISNULL(f.Del,0)=0 AND s.DocumentType IN(" & kinds & ")", "@f", docId, "@s", docSheet)
 
@@ -316,7 +316,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Dim store As Integer = Id(line, "store_id", path & "store_id", True)
             ' A store that does not exist is rejected only when DesktopWaits returns False. A
             ' store id of 0 skips the check but is still copied to the draft.
-            If store > 0 AndAlso CInt(SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblStore WHERE StoreID=@s", "@s", store)) <> 1 AndAlso Not DesktopWaits("WEB_STORE_NOT_ALLOWED", path & "store_id") Then Throw New SilaWebRejection("WEB_STORE_NOT_ALLOWED", path & "store_id")
+            If store > 0 AndAlso CInt(VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblStore WHERE StoreID=@s", "@s", store)) <> 1 AndAlso Not DesktopWaits("WEB_STORE_NOT_ALLOWED", path & "store_id") Then Throw New SilaWebRejection("WEB_STORE_NOT_ALLOWED", path & "store_id")
             draftLine.StoreId = store
         End If
 

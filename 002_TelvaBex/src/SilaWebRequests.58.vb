@@ -35,7 +35,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Next
         ' Hidden rows are left out, so a line_id pointing at one cannot be resolved through
         ' lineItems. The locks keep these lines unchanged until commit.
-        Dim lineMap = SilaStoreRepository.Table(c, tx, "SELECT h.IDNumber,h.ItemID,TRY_CONVERT(int,i.ItemType) ItemType FROM dbo.TblFatoraHaraka h WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblItem i ON i.ItemID=h.ItemID WHERE h.FatoraID=@d AND h.DocumentType=@s AND ISNULL(h.HideRow,0)<>1", "@d", saved.FatoraID, "@s", saved.DocumentType)
+        Dim lineMap = VelratoStoreRepository.Table(c, tx, "SELECT h.IDNumber,h.ItemID,TRY_CONVERT(int,i.ItemType) ItemType FROM dbo.TblFatoraHaraka h WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblItem i ON i.ItemID=h.ItemID WHERE h.FatoraID=@d AND h.DocumentType=@s AND ISNULL(h.HideRow,0)<>1", "@d", saved.FatoraID, "@s", saved.DocumentType)
         Dim lineItems = New Dictionary(Of Long, Tuple(Of Long, Integer))()
         For Each row As DataRow In lineMap.Rows
             lineItems(Convert.ToInt64(NumberOf(row, "IDNumber"))) = Tuple.Create(Convert.ToInt64(NumberOf(row, "ItemID")), Convert.ToInt32(NumberOf(row, "ItemType")))
@@ -213,23 +213,23 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim actor = Convert.ToInt64(request("UserNo"), Globalization.CultureInfo.InvariantCulture)
         Dim sketchReady = SilaMarbleFactoryService.SketchSchemaReady(c, tx)
         For Each group As DesktopMarbleGroup In groups
-            SilaStoreRepository.Exec(c, tx, "INSERT dbo.TblMarbleGroup(GroupID,FatoraID,DocumentType,MaterialLineID,LengthCm,WidthCm,ThicknessCm,PieceCount,ParcelReference,SourceBarcodeID,Version,SaveUser,SaveDate,SaveTime,Del) VALUES(@g,@d,@s,@m,@l,@w,@t,@p,@r,@b,@v,@u,CONVERT(date,GETDATE()),CONVERT(time,GETDATE()),0)", "@g", group.GroupID, "@d", CLng(saved.FatoraID), "@s", CLng(saved.DocumentType), "@m", If(group.MaterialLine > 0, CType(group.MaterialLine, Object), DBNull.Value), "@l", group.LengthCm, "@w", group.WidthCm, "@t", group.ThicknessCm, "@p", group.PieceCount, "@r", group.Parcel, "@b", CObj(group.SourceBarcode), "@v", group.Version, "@u", actor)
+            VelratoStoreRepository.Exec(c, tx, "INSERT dbo.TblMarbleGroup(GroupID,FatoraID,DocumentType,MaterialLineID,LengthCm,WidthCm,ThicknessCm,PieceCount,ParcelReference,SourceBarcodeID,Version,SaveUser,SaveDate,SaveTime,Del) VALUES(@g,@d,@s,@m,@l,@w,@t,@p,@r,@b,@v,@u,CONVERT(date,GETDATE()),CONVERT(time,GETDATE()),0)", "@g", group.GroupID, "@d", CLng(saved.FatoraID), "@s", CLng(saved.DocumentType), "@m", If(group.MaterialLine > 0, CType(group.MaterialLine, Object), DBNull.Value), "@l", group.LengthCm, "@w", group.WidthCm, "@t", group.ThicknessCm, "@p", group.PieceCount, "@r", group.Parcel, "@b", CObj(group.SourceBarcode), "@v", group.Version, "@u", actor)
             ' When the sketch column is missing, the sketch is not stored.
-            If sketchReady AndAlso Not String.IsNullOrEmpty(group.Sketch) Then SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblMarbleGroup SET SketchMarkup=@k WHERE GroupID=@g", "@k", group.Sketch, "@g", group.GroupID)
+            If sketchReady AndAlso Not String.IsNullOrEmpty(group.Sketch) Then VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblMarbleGroup SET SketchMarkup=@k WHERE GroupID=@g", "@k", group.Sketch, "@g", group.GroupID)
             ' A free-base material line gets a NULL unit name; any other material line is
             ' priced in square meters.
-            If group.MaterialLine > 0 Then SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatoraHaraka SET MarbleGroupID=@g,MarbleUnitName=@n WHERE IDNumber=@l AND FatoraID=@d AND DocumentType=@s", "@g", group.GroupID, "@n", If(group.FreeBase, CObj(DBNull.Value), CObj(SilaMarbleMath.UnitName(SilaMarbleUnit.SquareMeter))), "@l", group.MaterialLine, "@d", CLng(saved.FatoraID), "@s", CLng(saved.DocumentType))
+            If group.MaterialLine > 0 Then VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatoraHaraka SET MarbleGroupID=@g,MarbleUnitName=@n WHERE IDNumber=@l AND FatoraID=@d AND DocumentType=@s", "@g", group.GroupID, "@n", If(group.FreeBase, CObj(DBNull.Value), CObj(SilaMarbleMath.UnitName(SilaMarbleUnit.SquareMeter))), "@l", group.MaterialLine, "@d", CLng(saved.FatoraID), "@s", CLng(saved.DocumentType))
         Next
         For Each operation As DesktopMarbleOperation In operations
-            SilaStoreRepository.Exec(c, tx, "INSERT dbo.TblMarbleOperation(OperationID,GroupID,FatoraID,DocumentType,InvoiceLineID,ServiceItemID,ServiceName,SalesUnit,Edges,ManualSalesQuantity,SalesQuantity,SellingPrice,TechnicianTreeID,TechnicianName,WageUnit,WageKind,WageRate,ManualWageQuantity,WageQuantity,SaveUser,SaveDate,SaveTime,Del) VALUES(@o,@g,@d,@s,@l,@i,@n,@su,@e,@ms,@sq,@sp,@t,@tn,@wu,@wk,@wr,@mw,@wq,@u,CONVERT(date,GETDATE()),CONVERT(time,GETDATE()),0)", "@o", operation.OperationID, "@g", operation.GroupID, "@d", CLng(saved.FatoraID), "@s", CLng(saved.DocumentType), "@l", operation.Line, "@i", operation.ServiceItem, "@n", operation.ServiceName, "@su", operation.SalesUnit, "@e", operation.Edges, "@ms", If(operation.ManualSales.HasValue, CObj(operation.ManualSales.Value), DBNull.Value), "@sq", operation.SalesQuantity, "@sp", operation.SellingPrice, "@t", operation.Technician, "@tn", operation.TechnicianName, "@wu", operation.WageUnit, "@wk", operation.WageKind, "@wr", operation.WageRate, "@mw", If(operation.ManualWage.HasValue, CObj(operation.ManualWage.Value), DBNull.Value), "@wq", operation.WageQuantity, "@u", actor)
-            If sketchReady AndAlso Not String.IsNullOrEmpty(operation.Sketch) Then SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblMarbleOperation SET SketchMarkup=@k WHERE OperationID=@o", "@k", operation.Sketch, "@o", operation.OperationID)
+            VelratoStoreRepository.Exec(c, tx, "INSERT dbo.TblMarbleOperation(OperationID,GroupID,FatoraID,DocumentType,InvoiceLineID,ServiceItemID,ServiceName,SalesUnit,Edges,ManualSalesQuantity,SalesQuantity,SellingPrice,TechnicianTreeID,TechnicianName,WageUnit,WageKind,WageRate,ManualWageQuantity,WageQuantity,SaveUser,SaveDate,SaveTime,Del) VALUES(@o,@g,@d,@s,@l,@i,@n,@su,@e,@ms,@sq,@sp,@t,@tn,@wu,@wk,@wr,@mw,@wq,@u,CONVERT(date,GETDATE()),CONVERT(time,GETDATE()),0)", "@o", operation.OperationID, "@g", operation.GroupID, "@d", CLng(saved.FatoraID), "@s", CLng(saved.DocumentType), "@l", operation.Line, "@i", operation.ServiceItem, "@n", operation.ServiceName, "@su", operation.SalesUnit, "@e", operation.Edges, "@ms", If(operation.ManualSales.HasValue, CObj(operation.ManualSales.Value), DBNull.Value), "@sq", operation.SalesQuantity, "@sp", operation.SellingPrice, "@t", operation.Technician, "@tn", operation.TechnicianName, "@wu", operation.WageUnit, "@wk", operation.WageKind, "@wr", operation.WageRate, "@mw", If(operation.ManualWage.HasValue, CObj(operation.ManualWage.Value), DBNull.Value), "@wq", operation.WageQuantity, "@u", actor)
+            If sketchReady AndAlso Not String.IsNullOrEmpty(operation.Sketch) Then VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblMarbleOperation SET SketchMarkup=@k WHERE OperationID=@o", "@k", operation.Sketch, "@o", operation.OperationID)
             ' The service line is tagged with its group and sales unit, and its ItemCost is
             ' zeroed.
-            SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatoraHaraka SET MarbleGroupID=@g,MarbleUnitName=@n,ItemCost=0 WHERE IDNumber=@l AND FatoraID=@d AND DocumentType=@s", "@g", operation.GroupID, "@n", SilaMarbleMath.UnitName(CType(operation.SalesUnit, SilaMarbleUnit)), "@l", operation.Line, "@d", CLng(saved.FatoraID), "@s", CLng(saved.DocumentType))
+            VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatoraHaraka SET MarbleGroupID=@g,MarbleUnitName=@n,ItemCost=0 WHERE IDNumber=@l AND FatoraID=@d AND DocumentType=@s", "@g", operation.GroupID, "@n", SilaMarbleMath.UnitName(CType(operation.SalesUnit, SilaMarbleUnit)), "@l", operation.Line, "@d", CLng(saved.FatoraID), "@s", CLng(saved.DocumentType))
         Next
         For Each operation As DesktopMarbleOperation In operations
             Dim category As String = Nothing
-            If categories.TryGetValue(operation.OperationID, category) AndAlso Not String.IsNullOrEmpty(category) Then SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblMarbleOperation SET Category=@c WHERE OperationID=@o", "@c", category, "@o", operation.OperationID)
+            If categories.TryGetValue(operation.OperationID, category) AndAlso Not String.IsNullOrEmpty(category) Then VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblMarbleOperation SET Category=@c WHERE OperationID=@o", "@c", category, "@o", operation.OperationID)
         Next
         For Each cut As DesktopMarbleCut In cuts
             ' Groups that already have a cut-category operation skip the explicit cut wage.
@@ -241,6 +241,6 @@ Partial Public NotInheritable Class SilaWebRequests
         Next
         ' Runs only after every marble row has been written, so the flag is never set on a
         ' rejected payload.
-        SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET HasMarbleDetails=1 WHERE FatoraID=@d AND DocumentType=@s", "@d", CLng(saved.FatoraID), "@s", CLng(saved.DocumentType))
+        VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET HasMarbleDetails=1 WHERE FatoraID=@d AND DocumentType=@s", "@d", CLng(saved.FatoraID), "@s", CLng(saved.DocumentType))
     End Sub
 End Class

@@ -22,7 +22,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' TOP(1) with ORDER BY ReceivedUtc DESC takes the newest desktop invoice or return
             ' request still awaiting approval or processing. A row count other than 1 therefore
             ' means no match.
-            Dim webRequest = SilaStoreRepository.Table(c, tx, "EXEC sys.sp_executesql N'SELECT TOP(1) CONVERT(nvarchar(max),Payload) Payload,ISNULL(OfflineDevice,'''') OfflineDevice FROM sila_web.Request WHERE Origin=''desktop'' AND SheetID=@s AND DocumentID=@d AND Kind IN(''sale.invoice'',''sale.return'') AND State IN(''awaiting_approval'',''processing'') ORDER BY ReceivedUtc DESC',N'@s bigint,@d bigint',@s=@s,@d=@d", "@s", CLng(t.SheetID), "@d", CLng(t.DocumentID))
+            Dim webRequest = VelratoStoreRepository.Table(c, tx, "EXEC sys.sp_executesql N'SELECT TOP(1) CONVERT(nvarchar(max),Payload) Payload,ISNULL(OfflineDevice,'''') OfflineDevice FROM sila_web.Request WHERE Origin=''desktop'' AND SheetID=@s AND DocumentID=@d AND Kind IN(''sale.invoice'',''sale.return'') AND State IN(''awaiting_approval'',''processing'') ORDER BY ReceivedUtc DESC',N'@s bigint,@d bigint',@s=@s,@d=@d", "@s", CLng(t.SheetID), "@d", CLng(t.DocumentID))
             If webRequest.Rows.Count <> 1 OrElse IsDBNull(webRequest.Rows(0)("Payload")) Then Exit Sub
             Dim accrualNo As String
             Dim qaidRows As DataTable
@@ -39,14 +39,14 @@ Partial Public NotInheritable Class SilaWebRequests
             If accrualNo = "" OrElse accrualNo.Length > 60 Then Exit Sub
             ' UPDLOCK keeps the accrual row locked until the transaction ends, so the uniqueness
             ' check and the update see the same number.
-            qaidRows = SilaStoreRepository.Table(c, tx, "SELECT DocumentType,DocumentID,ISNULL(DocumentNo,N'') DocumentNo FROM dbo.TblQaidNo WITH(UPDLOCK) WHERE QaidID=@q", "@q", qaidID)
+            qaidRows = VelratoStoreRepository.Table(c, tx, "SELECT DocumentType,DocumentID,ISNULL(DocumentNo,N'') DocumentNo FROM dbo.TblQaidNo WITH(UPDLOCK) WHERE QaidID=@q", "@q", qaidID)
             If qaidRows.Rows.Count <> 1 OrElse String.Equals(Convert.ToString(qaidRows.Rows(0)("DocumentNo"), CultureInfo.InvariantCulture).Trim(), accrualNo, StringComparison.Ordinal) Then Exit Sub
             webRequestSheetID = CLng(NumberOf(qaidRows.Rows(0), "DocumentType"))
             webRequestDocumentID = CLng(NumberOf(qaidRows.Rows(0), "DocumentID"))
             ' Uniqueness is checked against the accrual row's own DocumentType and DocumentID, not
             ' the invoice's sheet.
             If VelratoDocumentNumbering.NumberUsed(c, tx, webRequestSheetID, accrualNo, webRequestDocumentID, Convert.ToString(webRequest.Rows(0)("OfflineDevice"), CultureInfo.InvariantCulture), False) <> 0 Then Exit Sub
-            SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaidNo SET DocumentNo=@n WHERE QaidID=@q", "@n", accrualNo, "@q", qaidID)
+            VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblQaidNo SET DocumentNo=@n WHERE QaidID=@q", "@n", accrualNo, "@q", qaidID)
         End Sub
         ''' <summary>
         ''' This opens its own connection, so it reads only committed request data and runs outside
@@ -56,7 +56,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Using c As New SqlConnection(connectionString)
                 c.Open()
                 If CountOf(c, Nothing, "SELECT CASE WHEN COL_LENGTH(N'sila_web.Request',N'ResultJson') IS NULL THEN 0 ELSE 1 END") <> 1 Then Return False
-                Dim js = Convert.ToString(SilaStoreRepository.Scalar(c, Nothing, "EXEC sys.sp_executesql N'SELECT CONVERT(nvarchar(max),ResultJson) FROM sila_web.Request WHERE RequestID=@id',N'@id uniqueidentifier',@id=@id", "@id", requestId), CultureInfo.InvariantCulture)
+                Dim js = Convert.ToString(VelratoStoreRepository.Scalar(c, Nothing, "EXEC sys.sp_executesql N'SELECT CONVERT(nvarchar(max),ResultJson) FROM sila_web.Request WHERE RequestID=@id',N'@id uniqueidentifier',@id=@id", "@id", requestId), CultureInfo.InvariantCulture)
                 If String.IsNullOrWhiteSpace(js) Then Return False
                 Try
                     Dim review = TryCast(JObject.Parse(js)("review"), JArray)
@@ -135,7 +135,7 @@ Partial Public NotInheritable Class SilaWebRequests
             draftLine.BarcodeText = code
             ' The barcode must belong to the line's item. UPDLOCK,HOLDLOCK keeps the row locked
             ' until the transaction ends.
-            Dim barcodeToken = SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) BarcodeID FROM dbo.TblBarcode WITH(UPDLOCK,HOLDLOCK) WHERE ItemID=@i AND ItemBarcode=@b ORDER BY BarcodeID", "@i", draftLine.ItemId, "@b", code)
+            Dim barcodeToken = VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) BarcodeID FROM dbo.TblBarcode WITH(UPDLOCK,HOLDLOCK) WHERE ItemID=@i AND ItemBarcode=@b ORDER BY BarcodeID", "@i", draftLine.ItemId, "@b", code)
             If barcodeToken Is Nothing OrElse IsDBNull(barcodeToken) Then
                 ' An unknown slab is reported through DesktopWaits and the line is left out of the
                 ' slab set, so the later checks skip it.
@@ -178,7 +178,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' This only ever sets BarcodeSale to 1 and never clears it. The other invoice must not
             ' be waiting (a NULL DocumentWait counts as waiting), must not be deleted, must be on
             ' a sheet whose DocumentType is 1, and must have a FatoraType other than 2.
-            SilaStoreRepository.Exec(c, tx, "UPDATE b SET BarcodeSale=1 FROM dbo.TblBarcode b WHERE ISNULL(b.BarcodeSale,0)=0 AND b.BarcodeID IN (SELECT h.CysarexBarcodeID FROM dbo.TblFatoraHaraka h WHERE h.FatoraID=@f AND h.DocumentType=@s AND ISNULL(h.CysarexBarcodeID,0)<>0) AND EXISTS(SELECT 1 FROM dbo.TblFatoraHaraka h2 JOIN dbo.TblFatora f2 ON f2.FatoraID=h2.FatoraID AND f2.DocumentType=h2.DocumentType JOIN dbo.TblSheet s2 ON s2.SheetID=f2.DocumentType WHERE h2.CysarexBarcodeID=b.BarcodeID AND NOT(h2.FatoraID=@f AND h2.DocumentType=@s) AND ISNULL(f2.DocumentWait,1)=0 AND ISNULL(f2.Del,0)=0 AND s2.DocumentType=1 AND ISNULL(f2.FatoraType,0)<>2)", "@f", invoice, "@s", sheet)
+            VelratoStoreRepository.Exec(c, tx, "UPDATE b SET BarcodeSale=1 FROM dbo.TblBarcode b WHERE ISNULL(b.BarcodeSale,0)=0 AND b.BarcodeID IN (SELECT h.CysarexBarcodeID FROM dbo.TblFatoraHaraka h WHERE h.FatoraID=@f AND h.DocumentType=@s AND ISNULL(h.CysarexBarcodeID,0)<>0) AND EXISTS(SELECT 1 FROM dbo.TblFatoraHaraka h2 JOIN dbo.TblFatora f2 ON f2.FatoraID=h2.FatoraID AND f2.DocumentType=h2.DocumentType JOIN dbo.TblSheet s2 ON s2.SheetID=f2.DocumentType WHERE h2.CysarexBarcodeID=b.BarcodeID AND NOT(h2.FatoraID=@f AND h2.DocumentType=@s) AND ISNULL(f2.DocumentWait,1)=0 AND ISNULL(f2.Del,0)=0 AND s2.DocumentType=1 AND ISNULL(f2.FatoraType,0)<>2)", "@f", invoice, "@s", sheet)
         End Sub
 
         Private Shared Function DesktopSlabRows(body As JObject) As List(Of JObject)
@@ -244,18 +244,18 @@ Partial Public NotInheritable Class SilaWebRequests
                 Dim code = Text(row, "barcode", ImportMaxColumns, rowPath & "barcode").Trim()
                 Dim changes = CardChanges(row, "changes", rowPath, SlabRowFields, Nothing)
                 If changes.Count = 0 Then Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", rowPath & "changes")
-                Dim current = SilaStoreRepository.Table(c, tx, sourceSql, "@i", itemId, "@b", code)
+                Dim current = VelratoStoreRepository.Table(c, tx, sourceSql, "@i", itemId, "@b", code)
                 If current.Rows.Count = 0 AndAlso created Then
                     ' A new barcode must not match any item's barcode or pack value.
                     If CountOf(c, tx, "SELECT COUNT(*) FROM dbo.TblBarcode WITH(UPDLOCK,HOLDLOCK) WHERE ItemBarcode=@b OR Alhozma=@b", "@b", code) > 0 Then Throw New SilaWebRejection("WEB_BARCODE_TAKEN", rowPath & "barcode")
                     ' The default unit is looked up once and reused for every inserted slab of
                     ' this item.
-                    If defaultUnitId = 0 Then defaultUnitId = Convert.ToInt64(If(SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) UnitID FROM dbo.TblUnity WHERE ItemID=@i AND UnitDefult=1 ORDER BY UnitID", "@i", itemId), 0L), CultureInfo.InvariantCulture)
+                    If defaultUnitId = 0 Then defaultUnitId = Convert.ToInt64(If(VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) UnitID FROM dbo.TblUnity WHERE ItemID=@i AND UnitDefult=1 ORDER BY UnitID", "@i", itemId), 0L), CultureInfo.InvariantCulture)
                     If defaultUnitId <= 0 Then Throw New SilaWebRejection("WEB_ITEM_DEFAULT_UNIT_MISSING", rowPath & "barcode")
                     ' The row is read back through sourceSql so it has the same columns as an
                     ' existing slab.
-                    SilaStoreRepository.Exec(c, tx, "INSERT dbo.TblBarcode(ItemID,BarcodeUnitID,ItemBarcode,BarcodeSale) VALUES(@i,@u,@b,0)", "@i", itemId, "@u", defaultUnitId, "@b", code)
-                    current = SilaStoreRepository.Table(c, tx, sourceSql, "@i", itemId, "@b", code)
+                    VelratoStoreRepository.Exec(c, tx, "INSERT dbo.TblBarcode(ItemID,BarcodeUnitID,ItemBarcode,BarcodeSale) VALUES(@i,@u,@b,0)", "@i", itemId, "@u", defaultUnitId, "@b", code)
+                    current = VelratoStoreRepository.Table(c, tx, sourceSql, "@i", itemId, "@b", code)
                 End If
                 If current.Rows.Count = 0 Then
                     run.Pending.Add(key)
@@ -309,7 +309,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     End Select
                 Next
                 If assignments.Count > 0 Then
-                    SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblBarcode SET " & String.Join(",", assignments) & " WHERE BarcodeID=@id", parameters.ToArray())
+                    VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblBarcode SET " & String.Join(",", assignments) & " WHERE BarcodeID=@id", parameters.ToArray())
                     If Not created Then CardHistory(c, tx, run, user.UserNo, "تعديل باركود", "تعديل الباركود: [ " & code & " ]  في" & itemLabel)
                     ' A row can be both Applied and Pending when only some of its changes went
                     ' through.
@@ -319,7 +319,7 @@ Partial Public NotInheritable Class SilaWebRequests
             Next
             ' Runs once after the loop. It sets the item's default barcode to the lowest-ID
             ' barcode with no pack value, or NULL if there is none.
-            If packChanged Then SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblItem SET DefultItemBarcode=(SELECT TOP(1) b.ItemBarcode FROM dbo.TblBarcode b WHERE b.ItemID=dbo.TblItem.ItemID AND (b.Alhozma IS NULL OR b.Alhozma='') ORDER BY b.BarcodeID) WHERE ItemID=@i", "@i", itemId)
+            If packChanged Then VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblItem SET DefultItemBarcode=(SELECT TOP(1) b.ItemBarcode FROM dbo.TblBarcode b WHERE b.ItemID=dbo.TblItem.ItemID AND (b.Alhozma IS NULL OR b.Alhozma='') ORDER BY b.BarcodeID) WHERE ItemID=@i", "@i", itemId)
         End Sub
 
     Public NotInheritable Class SilaWebBatchApproveResult

@@ -16,13 +16,13 @@ Partial Public NotInheritable Class SilaWebRequests
                 c.Open()
                 ' OBJECT_ID returns NULL when the request table is missing. That case is reported
                 ' as an invalid envelope and nothing else is touched.
-                If IsDBNull(SilaStoreRepository.Scalar(c, Nothing,
+                If IsDBNull(VelratoStoreRepository.Scalar(c, Nothing,
                     "SELECT OBJECT_ID(N'sila_web.Request')")) Then _
                     Return New SilaWebBatchApproveResult With {.Code = "WEB_INVALID_ENVELOPE"}
                 ' This first read happens outside any transaction and only picks the service and
                 ' isolation level. The row is read again under lock below, and the two reads must
                 ' agree.
-                Dim table As DataTable = SilaStoreRepository.Table(c, Nothing,
+                Dim table As DataTable = VelratoStoreRepository.Table(c, Nothing,
                     "SELECT Kind,State,ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID FROM sila_web.Request WHERE RequestID=@id",
                     "@id", requestId)
                 If table.Rows.Count <> 1 Then Return New SilaWebBatchApproveResult With {
@@ -44,7 +44,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 ' Serializable transaction, and invoice.approve gets it only when its sheet's
                 ' DocumentType is 14.
                 Dim invoice As Boolean = serviceKind = "invoice.approve" AndAlso
-                    Convert.ToInt32(SilaStoreRepository.Scalar(c, Nothing,
+                    Convert.ToInt32(VelratoStoreRepository.Scalar(c, Nothing,
                         "SELECT ISNULL(DocumentType,0) FROM dbo.TblSheet WHERE SheetID=@s",
                         "@s", sheetId), Globalization.CultureInfo.InvariantCulture) = 14 OrElse
                     serviceKind = "financialtxn.approve"
@@ -55,7 +55,7 @@ Partial Public NotInheritable Class SilaWebRequests
                         invoice, Data.IsolationLevel.Serializable, Data.IsolationLevel.ReadCommitted))
                         ' UPDLOCK holds the request row until commit or rollback, so a second
                         ' approval of the same request waits here and then fails the state check.
-                        Dim current As DataTable = SilaStoreRepository.Table(c, tx,
+                        Dim current As DataTable = VelratoStoreRepository.Table(c, tx,
                             "SELECT * FROM sila_web.Request WITH(UPDLOCK,ROWLOCK) WHERE RequestID=@id",
                             "@id", requestId)
                     If current.Rows.Count <> 1 Then Throw New SilaWebRejection("WEB_DOCUMENT_NOT_FOUND", "document_id")
@@ -75,7 +75,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     If shift AndAlso Not IsDesktopRow(current.Rows(0)) Then Throw _
                         New SilaWebRejection("WEB_APPROVE_IN_DESKTOP", "kind")
                     ' Checked before any write, and inside the transaction.
-                    SilaStoreRepository.DemandWritable(c, tx)
+                    VelratoStoreRepository.DemandWritable(c, tx)
                     If Not shift Then
                         ' Shift closes skip the period lock. A kind whose date comes back empty is
                         ' not checked either.
@@ -103,7 +103,7 @@ Partial Public NotInheritable Class SilaWebRequests
                             ' approval. The Finally block below still resets the thread flags.
                             If result.State = "awaiting_approval" Then
                                 ' Keep the row awaiting approval and record its review.
-                                SilaStoreRepository.Exec(c, tx,
+                                VelratoStoreRepository.Exec(c, tx,
                                     "UPDATE sila_web.Request SET DocumentID=@d,DocumentNo=@n " &
                                     "WHERE RequestID=@id AND State='awaiting_approval'",
                                     "@d", result.DocumentID, "@n", If(result.DocumentNo, ""),
@@ -111,7 +111,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                 ' ResultJson may not exist, so the update runs as dynamic SQL
                                 ' behind COL_LENGTH. The quotes around awaiting_approval are
                                 ' doubled because they sit inside an N'' literal.
-                                SilaStoreRepository.Exec(c, tx,
+                                VelratoStoreRepository.Exec(c, tx,
                                     "IF COL_LENGTH(N'sila_web.Request',N'ResultJson') IS NOT NULL " &
                                     "EXEC sys.sp_executesql N'UPDATE sila_web.Request SET ResultCode=@r,ResultJson=@j " &
                                     "WHERE RequestID=@id AND State=''awaiting_approval''',N'@r varchar(60),@j nvarchar(max),@id uniqueidentifier',@r=@r,@j=@j,@id=@id",
@@ -122,7 +122,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                     .Code = BatchShiftWaitingCode, .Field = "shift_id",
                                     .Note = SilaWebSyncCenterService.ReviewText(result.ResultJson)}
                             End If
-                            SilaStoreRepository.Exec(c, tx,
+                            VelratoStoreRepository.Exec(c, tx,
                                 "UPDATE sila_web.Request SET DocumentID=@d,DocumentNo=@n WHERE RequestID=@id AND State='awaiting_approval'",
                                 "@d", result.DocumentID, "@n", If(result.DocumentNo, ""), "@id", requestId)
                         ElseIf serviceKind = BatchCountService Then
@@ -162,7 +162,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                 "v1_core_journal_stamp")))
                             ' Kinds other than invoice, receipt and financial transaction read the
                             ' journal stamp.
-                            Dim editStamp As String = Convert.ToString(SilaStoreRepository.Scalar(c, tx,
+                            Dim editStamp As String = Convert.ToString(VelratoStoreRepository.Scalar(c, tx,
                                 "SELECT TOP(1) EditStamp FROM sila_web." & stampKind & "(@s,@d)",
                                 "@s", sheetId, "@d", documentId), Globalization.CultureInfo.InvariantCulture)
                             Dim documentBody As New JObject(
@@ -192,7 +192,7 @@ Partial Public NotInheritable Class SilaWebRequests
                             Throw New SilaWebRejection("WEB_PURCHASE_VARIANCE_REASON_REQUIRED", "variance_reason")
                         End If
                         postedDocNo = result.DocumentNo
-                        Dim mark As SqlClient.SqlCommand = SilaStoreRepository.Cmd(c, tx,
+                        Dim mark As SqlClient.SqlCommand = VelratoStoreRepository.Cmd(c, tx,
                             "UPDATE sila_web.Request SET State='done',LastActor=@a,ProcessedUtc=SYSUTCDATETIME() " &
                             "WHERE RequestID=@id AND State='awaiting_approval'",
                             "@a", actor, "@id", requestId)
@@ -216,7 +216,7 @@ Partial Public NotInheritable Class SilaWebRequests
                         If renumbered <> "" Then auditDetail.Add("renumbered", renumbered)
                         ' The Detail column is optional. Without it the audit row is still
                         ' written, but the JSON detail is dropped.
-                        SilaStoreRepository.Exec(c, tx,
+                        VelratoStoreRepository.Exec(c, tx,
                             "IF COL_LENGTH(N'sila_web.Audit',N'Detail') IS NULL " &
                             "INSERT sila_web.Audit(Actor,Action,EntityID) VALUES(@u,@a,@e) " &
                             "ELSE EXEC sys.sp_executesql N'INSERT sila_web.Audit(Actor,Action,EntityID,Detail) " &
@@ -238,7 +238,7 @@ Partial Public NotInheritable Class SilaWebRequests
                             ' Only shift.open rows whose shift has a non-zero ShiftStatus are
                             ' closed. OUTPUT collects them so each gets its own audit row, and
                             ' those audit rows are written only when Detail exists.
-                            SilaStoreRepository.Exec(c, tx,
+                            VelratoStoreRepository.Exec(c, tx,
                                 "DECLARE @opens TABLE(RequestID uniqueidentifier NOT NULL,UserNo bigint NOT NULL); " &
                                 "UPDATE r SET r.State='done',r.LastActor=@a,r.ProcessedUtc=SYSUTCDATETIME() " &
                                 "OUTPUT inserted.RequestID,inserted.UserNo INTO @opens " &
@@ -267,7 +267,7 @@ Partial Public NotInheritable Class SilaWebRequests
                         EndDesktopRequest()
                         If siteScoped Then
                             Try
-                                SilaStoreRepository.Exec(c, Nothing,
+                                VelratoStoreRepository.Exec(c, Nothing,
                                     "EXEC sys.sp_set_session_context @key=N'sila_privacy_session',@value=NULL")
                             Catch
                                 SqlClient.SqlConnection.ClearPool(c)
@@ -367,7 +367,7 @@ Partial Public NotInheritable Class SilaWebRequests
             sql = "SELECT TOP(1) DocumentDate FROM dbo.TblQaidNo WHERE DocumentID=@d AND DocumentType=@s AND ISNULL(Del,0)<>1"
         End If
         ' The sheet id is matched against DocumentType in every query.
-        Dim raw As Object = SilaStoreRepository.Scalar(c, tx, sql, "@d", documentId, "@s", sheetId)
+        Dim raw As Object = VelratoStoreRepository.Scalar(c, tx, sql, "@d", documentId, "@s", sheetId)
         If raw Is Nothing OrElse IsDBNull(raw) Then Return Nothing
         ' Only the date part is kept, so a time of day never shifts the lock decision.
         Return Convert.ToDateTime(raw, Globalization.CultureInfo.InvariantCulture).Date

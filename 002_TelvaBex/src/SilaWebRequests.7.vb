@@ -11,7 +11,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim canonical As String = Nothing
         ' Returns 1 only when the ResultJson column exists.
         If CountOf(c, Nothing, "SELECT CASE WHEN COL_LENGTH(N'sila_web.Request',N'ResultJson') IS NULL THEN 0 ELSE 1 END") = 1 Then
-            Dim stored As String = Convert.ToString(SilaStoreRepository.Scalar(c, Nothing, "SELECT CONVERT(nvarchar(max),ResultJson) FROM sila_web.Request WHERE RequestID=@id", "@id", requestId), CultureInfo.InvariantCulture)
+            Dim stored As String = Convert.ToString(VelratoStoreRepository.Scalar(c, Nothing, "SELECT CONVERT(nvarchar(max),ResultJson) FROM sila_web.Request WHERE RequestID=@id", "@id", requestId), CultureInfo.InvariantCulture)
             If Not String.IsNullOrWhiteSpace(stored) Then
                 Try
                     Dim payload = JObject.Parse(stored)
@@ -32,13 +32,13 @@ Partial Public NotInheritable Class SilaWebRequests
             End If
         End If
         If canonical Is Nothing Then
-            SilaStoreRepository.Exec(c, Nothing, "UPDATE sila_web.Request SET ResultCode=@r WHERE RequestID=@id AND State='awaiting_approval'", "@r", code, "@id", requestId)
+            VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.Request SET ResultCode=@r WHERE RequestID=@id AND State='awaiting_approval'", "@r", code, "@id", requestId)
         Else
             ' Wrapped in sp_executesql so ResultJson is resolved only when this statement runs. A
             ' plain UPDATE naming the column would fail to compile on a schema without it. Both
             ' branches touch the row only while it is still awaiting_approval; any other state
             ' leaves it unchanged without an error.
-            SilaStoreRepository.Exec(c, Nothing, "EXEC sys.sp_executesql N'UPDATE sila_web.Request SET ResultCode=@r,ResultJson=@j WHERE RequestID=@id AND State=''awaiting_approval''',N'@r varchar(60),@j nvarchar(max),@id uniqueidentifier',@r=@r,@j=@j,@id=@id",
+            VelratoStoreRepository.Exec(c, Nothing, "EXEC sys.sp_executesql N'UPDATE sila_web.Request SET ResultCode=@r,ResultJson=@j WHERE RequestID=@id AND State=''awaiting_approval''',N'@r varchar(60),@j nvarchar(max),@id uniqueidentifier',@r=@r,@j=@j,@id=@id",
                 "@r", code, "@j", canonical, "@id", requestId)
         End If
     End Sub
@@ -89,25 +89,25 @@ Partial Public NotInheritable Class SilaWebRequests
             Try
                 Using c As New SqlConnection(connectionString)
                     c.Open()
-                    Dim moduleTable As Object = SilaStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.ModuleLicense',N'U')")
+                    Dim moduleTable As Object = VelratoStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.ModuleLicense',N'U')")
                     ' Returning here skips the timestamp update, so the table check repeats on
                     ' every call until it exists.
                     If moduleTable Is Nothing OrElse IsDBNull(moduleTable) Then Return
-                    Dim scopeConstraint As Object = SilaStoreRepository.Scalar(c, Nothing, "SELECT COUNT(*) FROM sys.check_constraints WHERE name=N'CK_SilaWebModuleLicense_Scope' AND definition LIKE N'%projects%'")
+                    Dim scopeConstraint As Object = VelratoStoreRepository.Scalar(c, Nothing, "SELECT COUNT(*) FROM sys.check_constraints WHERE name=N'CK_SilaWebModuleLicense_Scope' AND definition LIKE N'%projects%'")
                     ' When the scope check constraint does not mention projects, only the first
                     ' four scopes are written. Branches and projects must therefore stay the last
                     ' two entries of the parallel arrays above.
                     Dim scopeCount As Integer = If(scopeConstraint IsNot Nothing AndAlso Not IsDBNull(scopeConstraint) AndAlso Convert.ToInt32(scopeConstraint) > 0, scopes.Length, 4)
                     For i = 0 To scopeCount - 1
-                        SilaStoreRepository.Exec(c, Nothing,
+                        VelratoStoreRepository.Exec(c, Nothing,
                              "MERGE sila_web.ModuleLicense AS t USING(SELECT @s Scope,@a Available) AS x ON t.Scope=x.Scope " &
                              "WHEN MATCHED THEN UPDATE SET Available=x.Available,CheckedUtc=SYSUTCDATETIME() " &
                              "WHEN NOT MATCHED THEN INSERT(Scope,Available,CheckedUtc) VALUES(x.Scope,x.Available,SYSUTCDATETIME());",
                              "@s", scopes(i), "@a", available(i))
                     Next
-                    Dim featureTable As Object = SilaStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.FeatureLicense',N'U')")
+                    Dim featureTable As Object = VelratoStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.FeatureLicense',N'U')")
                     If featureTable IsNot Nothing AndAlso Not IsDBNull(featureTable) Then
-                        Dim serialsConstraint As Object = SilaStoreRepository.Scalar(c, Nothing, "SELECT COUNT(*) FROM sys.check_constraints WHERE name=N'CK_SilaWebFeatureLicense_Feature' AND definition LIKE N'%serials%'")
+                        Dim serialsConstraint As Object = VelratoStoreRepository.Scalar(c, Nothing, "SELECT COUNT(*) FROM sys.check_constraints WHERE name=N'CK_SilaWebFeatureLicense_Feature' AND definition LIKE N'%serials%'")
                         ' COUNT(*) never yields NULL, so no DBNull check is needed. The expiry row
                         ' is written only when the constraint admits serials.
                         If serialsConstraint IsNot Nothing AndAlso Convert.ToInt32(serialsConstraint) > 0 Then
@@ -121,7 +121,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                     expiryAvailable = False
                                 End Try
                             End Using
-                            SilaStoreRepository.Exec(c, Nothing,
+                            VelratoStoreRepository.Exec(c, Nothing,
                                  "MERGE sila_web.FeatureLicense AS t USING(SELECT 'expiry' Feature,@a Available) AS x ON t.Feature=x.Feature " &
                                  "WHEN MATCHED THEN UPDATE SET Available=x.Available,CheckedUtc=SYSUTCDATETIME() " &
                                  "WHEN NOT MATCHED THEN INSERT(Feature,Available,CheckedUtc) VALUES(x.Feature,x.Available,SYSUTCDATETIME());",
@@ -131,7 +131,7 @@ Partial Public NotInheritable Class SilaWebRequests
                             ' Serials is not written where the feature constraint does not admit
                             ' it; inserting it there would violate the constraint.
                             If features(i) = "serials" AndAlso (serialsConstraint Is Nothing OrElse Convert.ToInt32(serialsConstraint) = 0) Then Continue For
-                            SilaStoreRepository.Exec(c, Nothing,
+                            VelratoStoreRepository.Exec(c, Nothing,
                                 "MERGE sila_web.FeatureLicense AS t USING(SELECT @f Feature,@a Available) AS x ON t.Feature=x.Feature " &
                                 "WHEN MATCHED THEN UPDATE SET Available=x.Available,CheckedUtc=SYSUTCDATETIME() " &
                                 "WHEN NOT MATCHED THEN INSERT(Feature,Available,CheckedUtc) VALUES(x.Feature,x.Available,SYSUTCDATETIME());",
@@ -171,7 +171,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     End Using
                     If syncTable Is Nothing OrElse IsDBNull(syncTable) Then Return
 
-                    Dim users As DataTable = SilaStoreRepository.Table(c, Nothing, "SELECT a.UserNo FROM sila_web.UserAccess a JOIN dbo.TblUser u ON u.UserNo=a.UserNo WHERE a.WebEnabled=1 ORDER BY a.UserNo")
+                    Dim users As DataTable = VelratoStoreRepository.Table(c, Nothing, "SELECT a.UserNo FROM sila_web.UserAccess a JOIN dbo.TblUser u ON u.UserNo=a.UserNo WHERE a.WebEnabled=1 ORDER BY a.UserNo")
                     ' Keys are deduplicated case-insensitively and sorted ordinally. This makes
                     ' the canonical string, and so the hash, the same from run to run for the same
                     ' grants.
@@ -234,7 +234,7 @@ Partial Public NotInheritable Class SilaWebRequests
                             newHash = sha.ComputeHash(Text.Encoding.UTF8.GetBytes(canonical.ToString()))
                         End Using
 
-                        Dim oldHashValue As Object = SilaStoreRepository.Scalar(c, Nothing, "SELECT Hash FROM sila_web.UserCapabilitySync WHERE UserNo=@u", "@u", userNo)
+                        Dim oldHashValue As Object = VelratoStoreRepository.Scalar(c, Nothing, "SELECT Hash FROM sila_web.UserCapabilitySync WHERE UserNo=@u", "@u", userNo)
                         ' Equal hashes mean the stored rows already match, so the delete and bulk
                         ' insert are skipped below. The sync row and publish still run.
                         Dim userCapabilitySetCurrent As Boolean = oldHashValue IsNot Nothing AndAlso Not IsDBNull(oldHashValue) AndAlso System.Linq.Enumerable.SequenceEqual(DirectCast(oldHashValue, Byte()), newHash)
@@ -256,7 +256,7 @@ Partial Public NotInheritable Class SilaWebRequests
                             If Not userCapabilitySetCurrent Then
                                 ' Delete and bulk insert share tx, so the set is swapped as a
                                 ' whole or not at all.
-                                SilaStoreRepository.Exec(c, tx, "DELETE FROM sila_web.UserCapability WHERE UserNo=@u", "@u", userNo)
+                                VelratoStoreRepository.Exec(c, tx, "DELETE FROM sila_web.UserCapability WHERE UserNo=@u", "@u", userNo)
                                 Dim capabilityRows As DataTable = New DataTable()
                                 capabilityRows.Columns.Add("UserNo", GetType(Long))
                                 capabilityRows.Columns.Add("PermissionKey", GetType(String))
@@ -274,7 +274,7 @@ Partial Public NotInheritable Class SilaWebRequests
                             End If
                             ' Merged even when unchanged, so CheckedUtc records every successful
                             ' check.
-                            SilaStoreRepository.Exec(c, tx,
+                            VelratoStoreRepository.Exec(c, tx,
                                  "MERGE sila_web.UserCapabilitySync AS t USING(SELECT @u UserNo,@h Hash) AS x ON t.UserNo=x.UserNo " &
                                  "WHEN MATCHED THEN UPDATE SET Hash=x.Hash,CheckedUtc=SYSUTCDATETIME() " &
                                  "WHEN NOT MATCHED THEN INSERT(UserNo,Hash,CheckedUtc) VALUES(x.UserNo,x.Hash,SYSUTCDATETIME());",
@@ -282,7 +282,7 @@ Partial Public NotInheritable Class SilaWebRequests
                             ' Refresh classification sessions in the same
                             ' transaction as the capability swap.
                             If classificationEnabled Then
-                                SilaStoreRepository.Exec(c, tx, "IF OBJECT_ID(N'sila_web.SilaRefreshClassificationSessions',N'P') IS NOT NULL EXEC sila_web.SilaRefreshClassificationSessions @user=@u", "@u", userNo)
+                                VelratoStoreRepository.Exec(c, tx, "IF OBJECT_ID(N'sila_web.SilaRefreshClassificationSessions',N'P') IS NOT NULL EXEC sila_web.SilaRefreshClassificationSessions @user=@u", "@u", userNo)
                             End If
                             SilaWebNativeReadScope.Publish(c, tx, nativeScope, results)
                             tx.Commit()
@@ -291,7 +291,7 @@ Partial Public NotInheritable Class SilaWebRequests
 
                     ' Runs outside any transaction, after the loop. It removes rows only for users
                     ' no longer WebEnabled; users skipped above keep theirs.
-                    SilaStoreRepository.Exec(c, Nothing,
+                    VelratoStoreRepository.Exec(c, Nothing,
                          "DELETE c FROM sila_web.UserCapability c WHERE NOT EXISTS(SELECT 1 FROM sila_web.UserAccess a WHERE a.UserNo=c.UserNo AND a.WebEnabled=1); " &
                          "DELETE s FROM sila_web.UserCapabilitySync s WHERE NOT EXISTS(SELECT 1 FROM sila_web.UserAccess a WHERE a.UserNo=s.UserNo AND a.WebEnabled=1);")
                 End Using
@@ -322,7 +322,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' The discount text has % stripped and is trimmed before conversion. For example, " 12.5%
         ' " becomes 12.500, and anything unconvertible becomes 0. A missing security group also
         ' yields 0.
-        Dim d As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim d As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT u.UserNo,u.GroupNo,ISNULL(u.StoreID,0) StoreID,ISNULL(u.KhazenaID,0) KhazenaID," &
             "ISNULL(u.TreeCostID,0) TreeCostID,ISNULL(u.IsShiftEmployee,0) IsShiftEmployee," &
             "ISNULL(g.UserSarType,0) UserSarType," &
@@ -362,7 +362,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' A sheetId of 0 accepts any book of the kind. User 0 skips the group check. Otherwise the
         ' book must be linked to the user's primary group (if positive) or to one of the user's
         ' role groups.
-        Dim rows As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim rows As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT s.* FROM dbo.TblSheet s WHERE (@s=0 OR s.SheetID=@s) AND s.DocumentType=@k AND ISNULL(s.Del,0)=0 " &
             BookBranchFilter(user) &
             "AND (@u=0 OR EXISTS(SELECT 1 FROM dbo.TblGroupAndSheet g WHERE g.SheetID=s.SheetID AND g.GroupNo IN(SELECT u.GroupNo FROM dbo.TblUser u WHERE u.UserNo=@u AND ISNULL(u.GroupNo,0)>0 UNION SELECT r.GroupNo FROM dbo.TblUserSecurityRole r WHERE r.UserNo=@u))) ORDER BY s.SheetID",
@@ -391,7 +391,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If desktopShift > 0 Then Return desktopShift
         ' The newest open shift (status 0 or NULL) that the user owns, or in which the user is an
         ' active member.
-        Dim value As Object = SilaStoreRepository.Scalar(c, tx,
+        Dim value As Object = VelratoStoreRepository.Scalar(c, tx,
             "SELECT TOP(1) s.ShiftID FROM dbo.TblUserShift s" &
             " WHERE ISNULL(s.ShiftStatus,0)=0" &
             " AND (s.UserNo=@u OR EXISTS(SELECT 1 FROM dbo.TblUserShiftMember m WHERE m.ShiftID=s.ShiftID AND m.UserNo=@u AND ISNULL(m.MemberStatus,0)=0))" &

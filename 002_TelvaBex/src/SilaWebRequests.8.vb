@@ -10,7 +10,7 @@ Private Shared Sub RequireLeafUnder(c As SqlConnection, tx As SqlTransaction, ac
     Dim ancestry = "WITH up AS(SELECT TreeID,TreeParentID,0 Depth FROM dbo.TblTree WHERE TreeID=@a UNION ALL SELECT p.TreeID,p.TreeParentID,u.Depth+1 FROM dbo.TblTree p JOIN up u ON p.TreeID=u.TreeParentID WHERE u.Depth<60) "
     ' The root comes from the first TblTreeStatic row by IDNumber. A root of 0 or less matches
     ' nothing, so every account is rejected.
-    Dim ok = Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, ancestry & "SELECT COUNT(*) FROM dbo.TblTree t WHERE t.TreeID=@a AND ISNULL(t.Del,0)=0 AND ISNULL(t.HideTree,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)=0) AND EXISTS(SELECT 1 FROM up JOIN (SELECT TOP(1) [" & rootColumn & "] Root FROM dbo.TblTreeStatic ORDER BY IDNumber) r ON up.TreeID=r.Root AND r.Root>0)", "@a", account))
+    Dim ok = Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, ancestry & "SELECT COUNT(*) FROM dbo.TblTree t WHERE t.TreeID=@a AND ISNULL(t.Del,0)=0 AND ISNULL(t.HideTree,0)=0 AND NOT EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)=0) AND EXISTS(SELECT 1 FROM up JOIN (SELECT TOP(1) [" & rootColumn & "] Root FROM dbo.TblTreeStatic ORDER BY IDNumber) r ON up.TreeID=r.Root AND r.Root>0)", "@a", account))
     If ok <> 1 Then Throw New SilaWebRejection("WEB_ACCOUNT_UNAVAILABLE", field)
 End Sub
 
@@ -34,13 +34,13 @@ End Sub
 Private Shared Function IsLeafUnder(c As SqlConnection, tx As SqlTransaction, account As Integer, rootColumn As String, visibleOnly As Boolean) As Boolean
     Dim ancestry = "WITH up AS(SELECT TreeID,TreeParentID,0 Depth FROM dbo.TblTree WHERE TreeID=@a UNION ALL SELECT p.TreeID,p.TreeParentID,u.Depth+1 FROM dbo.TblTree p JOIN up u ON p.TreeID=u.TreeParentID WHERE u.Depth<60) "
     ' @v=0 lets hidden accounts through. A count other than 1 means false.
-    Return Convert.ToInt32(SilaStoreRepository.Scalar(c, tx, ancestry & "SELECT COUNT(*) FROM dbo.TblTree t WHERE t.TreeID=@a AND ISNULL(t.Del,0)=0 AND (ISNULL(t.HideTree,0)=0 OR @v=0) AND NOT EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)=0) AND EXISTS(SELECT 1 FROM up JOIN (SELECT TOP(1) [" & rootColumn & "] Root FROM dbo.TblTreeStatic ORDER BY IDNumber) r ON up.TreeID=r.Root AND r.Root>0)", "@a", account, "@v", If(visibleOnly, 1, 0))) = 1
+    Return Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx, ancestry & "SELECT COUNT(*) FROM dbo.TblTree t WHERE t.TreeID=@a AND ISNULL(t.Del,0)=0 AND (ISNULL(t.HideTree,0)=0 OR @v=0) AND NOT EXISTS(SELECT 1 FROM dbo.TblTree k WHERE k.TreeParentID=t.TreeID AND ISNULL(k.Del,0)=0) AND EXISTS(SELECT 1 FROM up JOIN (SELECT TOP(1) [" & rootColumn & "] Root FROM dbo.TblTreeStatic ORDER BY IDNumber) r ON up.TreeID=r.Root AND r.Root>0)", "@a", account, "@v", If(visibleOnly, 1, 0))) = 1
 End Function
 
 Private Shared Function Currency(c As SqlConnection, tx As SqlTransaction, currencyId As Integer, Optional zeroIsOne As Boolean = False) As Decimal
     ' The currency row must exist even for the base currency, so an unknown id is rejected before
     ' the base shortcut.
-    Dim currencyTable = SilaStoreRepository.Table(c, tx, "SELECT CurrSarf FROM dbo.TblCurrency WHERE CurrID=@id AND ISNULL(Del,0)=0", "@id", currencyId)
+    Dim currencyTable = VelratoStoreRepository.Table(c, tx, "SELECT CurrSarf FROM dbo.TblCurrency WHERE CurrID=@id AND ISNULL(Del,0)=0", "@id", currencyId)
     If currencyTable.Rows.Count = 0 Then Throw New SilaWebRejection("WEB_CURRENCY_MISMATCH", "currency_id")
     If currencyId = BaseCurrency(c, tx) Then Return 1D
     Dim rateCell = currencyTable.Rows(0)("CurrSarf")
@@ -234,7 +234,7 @@ Private Shared Sub DemandHotelStay(c As SqlConnection, tx As SqlTransaction, use
     ' A stay clashes with another booking when it starts before that booking's real (or planned)
     ' check-out and its last night falls on or after that booking's check-in. So a stay from day
     ' 12 to day 14 does not clash with one from day 10 to day 12, because 12 < 12 is false.
-    Dim conflict = SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) f.FatoraID FROM dbo.TblFatora f WITH(UPDLOCK,HOLDLOCK) WHERE f.RoomID=@r AND ISNULL(f.Del,0)<>1 AND ISNULL(f.DocumentWait,0)<>1 AND f.FatoraID=f.HajezID AND f.DocumentType=f.HajezDocumentType AND NOT(f.FatoraID=@d AND f.DocumentType=@s) AND @in<ISNULL(f.RealCheckOutDate,f.CheckOutDate) AND DATEADD(day,-1,@out)>=f.CheckInDate", "@r", stay.RoomID, "@d", documentId, "@s", sheetId, "@in", stay.CheckIn, "@out", stay.CheckOut)
+    Dim conflict = VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) f.FatoraID FROM dbo.TblFatora f WITH(UPDLOCK,HOLDLOCK) WHERE f.RoomID=@r AND ISNULL(f.Del,0)<>1 AND ISNULL(f.DocumentWait,0)<>1 AND f.FatoraID=f.HajezID AND f.DocumentType=f.HajezDocumentType AND NOT(f.FatoraID=@d AND f.DocumentType=@s) AND @in<ISNULL(f.RealCheckOutDate,f.CheckOutDate) AND DATEADD(day,-1,@out)>=f.CheckInDate", "@r", stay.RoomID, "@d", documentId, "@s", sheetId, "@in", stay.CheckIn, "@out", stay.CheckOut)
     If conflict IsNot Nothing AndAlso Not IsDBNull(conflict) AndAlso Not DesktopWaits("WEB_ROOM_NOT_AVAILABLE", "hotel.room_id") Then Throw New SilaWebRejection("WEB_ROOM_NOT_AVAILABLE", "hotel.room_id")
 End Sub
 Private Shared Sub NormalizeHotelLines(c As SqlConnection, tx As SqlTransaction, body As JObject, stay As HotelStay)
@@ -257,7 +257,7 @@ Private Shared Sub NormalizeHotelLines(c As SqlConnection, tx As SqlTransaction,
     If Not updated Then
         ' Takes the default unit with a positive quantity first, then the lowest UnitID. The line
         ' is inserted at the top.
-        Dim room = SilaStoreRepository.Table(c, tx, "SELECT TOP(1) UnitID,ISNULL(UnitSar,0) UnitSar FROM dbo.TblUnity WHERE ItemID=@r AND ISNULL(UnitKmia,0)>0 ORDER BY CASE WHEN ISNULL(UnitDefult,0)=1 THEN 0 ELSE 1 END,UnitID", "@r", stay.RoomID)
+        Dim room = VelratoStoreRepository.Table(c, tx, "SELECT TOP(1) UnitID,ISNULL(UnitSar,0) UnitSar FROM dbo.TblUnity WHERE ItemID=@r AND ISNULL(UnitKmia,0)>0 ORDER BY CASE WHEN ISNULL(UnitDefult,0)=1 THEN 0 ELSE 1 END,UnitID", "@r", stay.RoomID)
         If room.Rows.Count = 0 Then Throw New SilaWebRejection("WEB_ROOM_UNAVAILABLE", "hotel.room_id")
         Dim price = NumberOf(room.Rows(0), "UnitSar")
         If price <= 0D Then Throw New SilaWebRejection("WEB_ROOM_LINE_REQUIRED", "lines")
@@ -268,9 +268,9 @@ Private Shared Sub ApplyHotelStay(c As SqlConnection, tx As SqlTransaction, stay
     If stay.BookingNamed Then
         ' A named booking without an id writes nothing.
         If stay.BookingId <= 0 Then Exit Sub
-        SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET RoomID=@r,CheckInDate=@in,CheckOutDate=@out,RoomStatus=@st,HajezDocumentType=@hs,HajezID=@h WHERE FatoraID=@d AND DocumentType=@s", "@r", stay.RoomID, "@in", stay.CheckIn, "@out", stay.CheckOut, "@st", stay.Status, "@hs", stay.BookingSheet, "@h", stay.BookingId, "@d", documentId, "@s", sheetId)
+        VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET RoomID=@r,CheckInDate=@in,CheckOutDate=@out,RoomStatus=@st,HajezDocumentType=@hs,HajezID=@h WHERE FatoraID=@d AND DocumentType=@s", "@r", stay.RoomID, "@in", stay.CheckIn, "@out", stay.CheckOut, "@st", stay.Status, "@hs", stay.BookingSheet, "@h", stay.BookingId, "@d", documentId, "@s", sheetId)
         Exit Sub
     End If
-    SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET RoomID=@r,CheckInDate=@in,CheckOutDate=@out,RoomStatus=@st,HajezDocumentType=CASE WHEN ISNULL(HajezID,0)=0 THEN DocumentType ELSE HajezDocumentType END,HajezID=CASE WHEN ISNULL(HajezID,0)=0 THEN FatoraID ELSE HajezID END WHERE FatoraID=@d AND DocumentType=@s", "@r", stay.RoomID, "@in", stay.CheckIn, "@out", stay.CheckOut, "@st", stay.Status, "@d", documentId, "@s", sheetId)
+    VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblFatora SET RoomID=@r,CheckInDate=@in,CheckOutDate=@out,RoomStatus=@st,HajezDocumentType=CASE WHEN ISNULL(HajezID,0)=0 THEN DocumentType ELSE HajezDocumentType END,HajezID=CASE WHEN ISNULL(HajezID,0)=0 THEN FatoraID ELSE HajezID END WHERE FatoraID=@d AND DocumentType=@s", "@r", stay.RoomID, "@in", stay.CheckIn, "@out", stay.CheckOut, "@st", stay.Status, "@d", documentId, "@s", sheetId)
 End Sub
 End Class

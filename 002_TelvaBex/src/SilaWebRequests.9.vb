@@ -41,7 +41,7 @@ Partial Public NotInheritable Class SilaWebRequests
     Private Shared Sub WriteHotelCheckout(c As SqlConnection, tx As SqlTransaction, t As DocTarget, value As Object)
         ' This updates every invoice row in this sheet for the same booking (HajezID and
         ' HajezDocumentType), not only the current document.
-        SilaStoreRepository.Exec(c, tx,
+        VelratoStoreRepository.Exec(c, tx,
             "UPDATE dbo.TblFatora SET RealCheckOutDate=@v WHERE HajezID=@h AND HajezDocumentType=@hs AND DocumentType=@s",
             New Object() {"@v", value, "@h", CLng(NumberOf(t.Header, "HajezID")), "@hs", CLng(NumberOf(t.Header, "HajezDocumentType")), "@s", t.SheetID})
     End Sub
@@ -87,7 +87,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If line.ItemId <= 0 OrElse line.Kmia < 0 OrElse checked.Contains(line.ItemId) Then Continue For
             ' Only the default unit is read. An item without one returns no row and is skipped.
             ' Stock is 0 when the store has no row.
-            Dim catRow = SilaStoreRepository.Table(c, tx,
+            Dim catRow = VelratoStoreRepository.Table(c, tx,
                 "SELECT TOP(1) LTRIM(RTRIM(CONVERT(nvarchar(20),ISNULL(a.ItemType,N'')))) ItemType,ISNULL(a.ItemMelsavelLow,0) ItemMelsavelLow,ISNULL(a.ItemCost,0) ItemCost,u.UnitID,ISNULL(u.UnitKmia,0) UnitKmia,ISNULL((SELECT TOP(1) StoreMelsavel FROM dbo.TblStoreItem WHERE ItemID=a.ItemID AND StoreID=@st),0) StoreMelsavel FROM dbo.TblItem a JOIN dbo.TblUnity u ON u.ItemID=a.ItemID AND u.UnitDefult=1 WHERE a.ItemID=@i",
                 "@i", line.ItemId, "@st", draft.StoreId)
             If catRow.Rows.Count = 0 Then Continue For
@@ -111,7 +111,7 @@ Partial Public NotInheritable Class SilaWebRequests
     ''' roles, further limited by branch.
     ''' </summary>
     Private Shared Function AutoPurchaseBooks(c As SqlConnection, tx As SqlTransaction, user As WebUser) As DataTable
-        Return SilaStoreRepository.Table(c, tx,
+        Return VelratoStoreRepository.Table(c, tx,
             "SELECT s.SheetID,CONVERT(nvarchar(200),ISNULL(s.SheetName,N'')) SheetName " &
             "FROM dbo.TblSheet s WHERE s.DocumentType=13 AND ISNULL(s.Del,0)=0 " & BookBranchFilter(user) & "AND (@u=0 OR EXISTS(SELECT 1 FROM dbo.TblGroupAndSheet g WHERE g.SheetID=s.SheetID AND g.GroupNo IN(SELECT u.GroupNo FROM dbo.TblUser u WHERE u.UserNo=@u AND ISNULL(u.GroupNo,0)>0 UNION SELECT r.GroupNo FROM dbo.TblUserSecurityRole r WHERE r.UserNo=@u))) ORDER BY s.SheetID",
             "@u", user.UserNo, "@b", user.Dims.CurrentBranchID)
@@ -153,7 +153,7 @@ Partial Public NotInheritable Class SilaWebRequests
                     New JProperty("id", Convert.ToInt32(NumberOf(b, "SheetID"))),
                     New JProperty("name", Convert.ToString(b("SheetName"), CultureInfo.InvariantCulture))})))
         Else
-            Dim src = SilaStoreRepository.Table(c, tx,
+            Dim src = VelratoStoreRepository.Table(c, tx,
             "SELECT f.*,CONVERT(nvarchar(200),ISNULL(s.SheetName,N'')) SourceSheetName " &
             "FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType " &
             "WHERE f.FatoraID=@d AND f.DocumentType=@s",
@@ -185,14 +185,14 @@ Partial Public NotInheritable Class SilaWebRequests
             ' The origin row is written only when a document was created. The NOT EXISTS guard
             ' keeps one row per document.
             If createdAny AndAlso ObjectExists(c, tx, "sila_web.DocumentOrigin") Then _
-            SilaStoreRepository.Exec(c, tx,
+            VelratoStoreRepository.Exec(c, tx,
             "IF NOT EXISTS(SELECT 1 FROM sila_web.DocumentOrigin WHERE SheetID=@s AND DocumentID=@d) " &
             "INSERT sila_web.DocumentOrigin(SheetID,DocumentID,Family,UserNo,RequestID) " &
             "VALUES(@s,@d,'invoice',@u,NULL)", "@s", targetSheet, "@d", targetDocument,
             "@u", user.UserNo)
             meta("sheet_id") = targetSheet : meta("document_id") = targetDocument
             meta("document_no") = Convert.ToString(
-            SilaStoreRepository.Scalar(c, tx, "SELECT DocumentNo FROM dbo.TblFatora WHERE FatoraID=@d AND DocumentType=@s", "@d", targetDocument, "@s", targetSheet),
+            VelratoStoreRepository.Scalar(c, tx, "SELECT DocumentNo FROM dbo.TblFatora WHERE FatoraID=@d AND DocumentType=@s", "@d", targetDocument, "@s", targetSheet),
             CultureInfo.InvariantCulture)
         End If
         ' Other keys already in ResultJson are kept. Only auto_purchase is replaced.
@@ -250,13 +250,13 @@ Partial Public NotInheritable Class SilaWebRequests
 
     Friend Shared Function DefaultPriceTable(c As SqlConnection, tx As SqlTransaction, item As Integer, unit As Integer, currencyId As Integer, rule As DesktopPriceRule) As DataTable
         ' @cap is bound only when the capped query is used.
-        If rule Is Nothing OrElse Not rule.CapturedUtc.HasValue Then Return SilaStoreRepository.Table(c, tx, DefaultPriceSql, "@i", item, "@u", unit, "@c", currencyId)
+        If rule Is Nothing OrElse Not rule.CapturedUtc.HasValue Then Return VelratoStoreRepository.Table(c, tx, DefaultPriceSql, "@i", item, "@u", unit, "@c", currencyId)
         Dim costBefore As Decimal
         ' A cost recorded for the item before the capture replaces ItemCost.
-        If rule.CostBefore.TryGetValue(item, costBefore) Then Return SilaStoreRepository.Table(
+        If rule.CostBefore.TryGetValue(item, costBefore) Then Return VelratoStoreRepository.Table(
         c, tx, DefaultPriceSqlFor(rule.CapturedUtc, costOverride:=True),
         "@i", item, "@u", unit, "@c", currencyId, "@cap", rule.CapturedUtc.Value, "@ich", 1, "@ic", costBefore)
-        Return SilaStoreRepository.Table(c, tx, DefaultPriceSqlFor(rule.CapturedUtc, costOverride:=False), "@i", item, "@u", unit, "@c", currencyId, "@cap", rule.CapturedUtc.Value)
+        Return VelratoStoreRepository.Table(c, tx, DefaultPriceSqlFor(rule.CapturedUtc, costOverride:=False), "@i", item, "@u", unit, "@c", currencyId, "@cap", rule.CapturedUtc.Value)
     End Function
 
     ''' <summary>

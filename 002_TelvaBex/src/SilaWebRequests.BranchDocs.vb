@@ -13,7 +13,7 @@ Partial Public NotInheritable Class SilaWebRequests
         SilaInventoryAtomicOperations.AcquireInvoicePostingLock(c, tx)
         Dim receiptReference As Long = BranchDocReceiptKey(c, tx, row, facts)
         Dim receiptRows As DataTable = If(receiptReference > 0,
-            SilaStoreRepository.Table(c, tx, "SELECT e.*,s.DocumentType AS FormType FROM dbo.TblEsal e WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblSheet s ON s.SheetID=e.DocumentType WHERE e.IDNumber=@k",
+            VelratoStoreRepository.Table(c, tx, "SELECT e.*,s.DocumentType AS FormType FROM dbo.TblEsal e WITH(UPDLOCK,HOLDLOCK) JOIN dbo.TblSheet s ON s.SheetID=e.DocumentType WHERE e.IDNumber=@k",
                   "@k", receiptReference), Nothing)
         If receiptRows Is Nothing OrElse receiptRows.Rows.Count <> 1 OrElse NumberOf(receiptRows.Rows(0), "Del") <> 0 Then
             ' A delete whose receipt is missing, duplicated or already marked deleted is reported
@@ -71,7 +71,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim target As New DocTarget With {.SheetID = sheetId, .DocumentID = receiptId, .Kind = docType, .Header = receiptRecord, .SheetRow = Sheet(c, tx, user, sheetId, docType), .QaidID = CLng(NumberOf(receiptRecord, "QaidID")), .SaveUser = CLng(NumberOf(receiptRecord, "SaveUser")), .ShiftID = CLng(NumberOf(receiptRecord, "ShiftID")), .Waiting = waiting, .DocumentNo = Convert.ToString(receiptRecord("DocumentNo"), Globalization.CultureInfo.InvariantCulture)}
         ' The count is discarded. The query only takes update locks on the journal row before
         ' anything is written.
-        If target.QaidID > 0 Then SilaStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblQaid WITH(UPDLOCK,HOLDLOCK) WHERE QaidID=@q", "@q", target.QaidID)
+        If target.QaidID > 0 Then VelratoStoreRepository.Scalar(c, tx, "SELECT COUNT(*) FROM dbo.TblQaid WITH(UPDLOCK,HOLDLOCK) WHERE QaidID=@q", "@q", target.QaidID)
         ' Rolling back to this savepoint undoes only this document's writes and keeps the
         ' surrounding transaction open for the caller.
         tx.Save(BranchDocSavePoint)
@@ -212,24 +212,24 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim result As VelratoReceiptEntrySaveResult = SilaReceiptEntryService.ReplaceWebReceipt(c, tx, t.DocumentID, receiptData, CInt(user.UserNo), linksBeforeDates)
         TagReceipt(c, tx, t.SheetID, t.DocumentID, result.QaidID, resolvedDims, Not receiptDims.IsEmpty)
         Dim receiptDate As Date? = newDateOf(row)
-        If receiptDate IsNot Nothing Then SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET DocumentDate=@d WHERE EsalID=@e AND DocumentType=@s; UPDATE dbo.TblQaidNo SET DocumentDate=@d WHERE QaidID=@q;",
+        If receiptDate IsNot Nothing Then VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET DocumentDate=@d WHERE EsalID=@e AND DocumentType=@s; UPDATE dbo.TblQaidNo SET DocumentDate=@d WHERE QaidID=@q;",
             "@d", newDateOf(row).Value, "@e", t.DocumentID, "@s", t.SheetID, "@q", result.QaidID)
         ' Each optional column is touched through sp_executesql. A plain UPDATE naming a missing
         ' column would fail when the whole batch compiles, even inside the IF. When the request
         ' has no reminder, the reminder columns are set to NULL.
-        SilaStoreRepository.Exec(c, tx, "IF COL_LENGTH(N'dbo.TblEsal',N'TreeName_da') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo.TblEsal SET TreeName_da=@n WHERE EsalID=@e AND DocumentType=@s',N'@n nvarchar(max),@e bigint,@s bigint',@n=@n,@e=@e,@s=@s;" &
+        VelratoStoreRepository.Exec(c, tx, "IF COL_LENGTH(N'dbo.TblEsal',N'TreeName_da') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo.TblEsal SET TreeName_da=@n WHERE EsalID=@e AND DocumentType=@s',N'@n nvarchar(max),@e bigint,@s bigint',@n=@n,@e=@e,@s=@s;" &
             "IF COL_LENGTH(N'dbo.TblEsal',N'ReminderDate') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo.TblEsal SET ReminderDate=@rd,ReminderTime=@rt,ReminderNote=@rn WHERE EsalID=@e AND DocumentType=@s',N'@rd date,@rt time,@rn nvarchar(max),@e bigint,@s bigint',@rd=@rd,@rt=@rt,@rn=@rn,@e=@e,@s=@s;" &
             "IF COL_LENGTH(N'dbo.TblQaidNo',N'ReminderDate') IS NOT NULL EXEC sys.sp_executesql N'UPDATE dbo.TblQaidNo SET ReminderDate=@rd,ReminderTime=@rt,ReminderNote=@rn WHERE QaidID=@q',N'@rd date,@rt time,@rn nvarchar(max),@q bigint',@rd=@rd,@rt=@rt,@rn=@rn,@q=@q;",
             "@n", If(creditAccountName, ""), "@rd", If(newReminderDate, CObj(DBNull.Value)), "@rt", If(newReminderTime, CObj(DBNull.Value)), "@rn", If(newReminderNote, CObj(DBNull.Value)), "@e", t.DocumentID, "@s", t.SheetID, "@q", result.QaidID)
         ApplyReceiptCurrency(c, tx, receiptData, result, Nothing)
         PreserveReceiptDraft(c, tx, t.SheetID, t.DocumentID, result.QaidID, BaseCurrency(c, tx))
         ' These are always overwritten, with 0 when no invoice was resolved.
-        SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET FatoraType=@t,FatoraID=@f WHERE EsalID=@e AND DocumentType=@s", "@t", invoiceSheet, "@f", invoiceId, "@e", t.DocumentID, "@s", t.SheetID)
+        VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblEsal SET FatoraType=@t,FatoraID=@f WHERE EsalID=@e AND DocumentType=@s", "@t", invoiceSheet, "@f", invoiceId, "@e", t.DocumentID, "@s", t.SheetID)
         Dim removed As New List(Of KeyValuePair(Of Long, Long))
         If links IsNot Nothing Then
             For Each item As KeyValuePair(Of Long, Long) In existing
                 If Not links.Contains(item) Then
-                    SilaStoreRepository.Exec(c, tx, "DELETE FROM dbo.TblEsalAndFatora WHERE EsalID=@e AND EsalDocumentType=@s AND FatoraID=@f AND FatoraDocumentType=@t", "@e", t.DocumentID, "@s", t.SheetID, "@f", item.Value, "@t", item.Key)
+                    VelratoStoreRepository.Exec(c, tx, "DELETE FROM dbo.TblEsalAndFatora WHERE EsalID=@e AND EsalDocumentType=@s AND FatoraID=@f AND FatoraDocumentType=@t", "@e", t.DocumentID, "@s", t.SheetID, "@f", item.Value, "@t", item.Key)
                     removed.Add(item)
                 End If
             Next

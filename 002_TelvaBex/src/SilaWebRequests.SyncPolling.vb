@@ -17,7 +17,7 @@ Partial Public NotInheritable Class SilaWebRequests
             ' run through sp_executesql only when their column or tables exist, so the batch still
             ' compiles without them. Memo rows come back only once the memo is deleted or has left
             ' Draft, and they are flagged cancelled unless the memo is Approved.
-            Using sel As SqlCommand = SilaStoreRepository.Cmd(cn, Nothing, "SELECT TOP(200) RequestID,Kind,ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID FROM sila_web.v1_admin_requests WHERE State='awaiting_approval' AND DocumentState='posted' ORDER BY ReceivedUtc;IF COL_LENGTH(N'sila_web.Request',N'Origin') IS NOT NULL AND OBJECT_ID(N'dbo.TblUserShift',N'U') IS NOT NULL EXEC sys.sp_executesql N'SELECT TOP(200) r.RequestID,r.Kind,ISNULL(r.SheetID,0) SheetID,ISNULL(r.DocumentID,0) DocumentID FROM sila_web.Request r JOIN dbo.TblUserShift s ON s.ShiftID=r.DocumentID AND ISNULL(s.ShiftStatus,0)<>0 WHERE r.State=''awaiting_approval'' AND r.Origin=''desktop'' AND r.Kind IN(''shift.open'',''shift.close'') AND ISNULL(r.DocumentID,0)>0 ORDER BY r.ReceivedUtc';IF OBJECT_ID(N'dbo.TblItemJardMemo',N'U') IS NOT NULL EXEC sys.sp_executesql N'SELECT TOP(200) r.RequestID,r.Kind,ISNULL(r.SheetID,0) SheetID,ISNULL(r.DocumentID,0) DocumentID,CONVERT(int,CASE WHEN ISNULL(m.Del,0)=1 OR ISNULL(m.SessionStatus,N''Draft'')<>N''Approved'' THEN 1 ELSE 0 END) MemoCancelled FROM sila_web.Request r JOIN dbo.TblItemJardMemo m ON m.JardSessionID=r.DocumentID AND m.SheetID=r.SheetID WHERE r.State=''awaiting_approval'' AND r.Kind=''stock.count.submit'' AND ISNULL(r.DocumentID,0)>0 AND (ISNULL(m.Del,0)=1 OR ISNULL(m.SessionStatus,N''Draft'')<>N''Draft'') ORDER BY r.ReceivedUtc'")
+            Using sel As SqlCommand = VelratoStoreRepository.Cmd(cn, Nothing, "SELECT TOP(200) RequestID,Kind,ISNULL(SheetID,0) SheetID,ISNULL(DocumentID,0) DocumentID FROM sila_web.v1_admin_requests WHERE State='awaiting_approval' AND DocumentState='posted' ORDER BY ReceivedUtc;IF COL_LENGTH(N'sila_web.Request',N'Origin') IS NOT NULL AND OBJECT_ID(N'dbo.TblUserShift',N'U') IS NOT NULL EXEC sys.sp_executesql N'SELECT TOP(200) r.RequestID,r.Kind,ISNULL(r.SheetID,0) SheetID,ISNULL(r.DocumentID,0) DocumentID FROM sila_web.Request r JOIN dbo.TblUserShift s ON s.ShiftID=r.DocumentID AND ISNULL(s.ShiftStatus,0)<>0 WHERE r.State=''awaiting_approval'' AND r.Origin=''desktop'' AND r.Kind IN(''shift.open'',''shift.close'') AND ISNULL(r.DocumentID,0)>0 ORDER BY r.ReceivedUtc';IF OBJECT_ID(N'dbo.TblItemJardMemo',N'U') IS NOT NULL EXEC sys.sp_executesql N'SELECT TOP(200) r.RequestID,r.Kind,ISNULL(r.SheetID,0) SheetID,ISNULL(r.DocumentID,0) DocumentID,CONVERT(int,CASE WHEN ISNULL(m.Del,0)=1 OR ISNULL(m.SessionStatus,N''Draft'')<>N''Approved'' THEN 1 ELSE 0 END) MemoCancelled FROM sila_web.Request r JOIN dbo.TblItemJardMemo m ON m.JardSessionID=r.DocumentID AND m.SheetID=r.SheetID WHERE r.State=''awaiting_approval'' AND r.Kind=''stock.count.submit'' AND ISNULL(r.DocumentID,0)>0 AND (ISNULL(m.Del,0)=1 OR ISNULL(m.SessionStatus,N''Draft'')<>N''Draft'') ORDER BY r.ReceivedUtc'")
                 Using da As New SqlDataAdapter(sel)
                     da.Fill(ranged)
                 End Using
@@ -37,7 +37,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 Using tx = cn.BeginTransaction(IsolationLevel.ReadCommitted)
                     ' The State guard makes a request listed twice, or already resolved elsewhere,
                     ' change 0 rows. Such a row gets no audit entry and is not counted.
-                    Dim upd = SilaStoreRepository.Cmd(cn, tx, "UPDATE sila_web.Request SET State=@st WHERE RequestID=@id AND State='awaiting_approval'",
+                    Dim upd = VelratoStoreRepository.Cmd(cn, tx, "UPDATE sila_web.Request SET State=@st WHERE RequestID=@id AND State='awaiting_approval'",
                                   "@st", If(cancelled, "cancelled", "done"), "@id", r("RequestID"))
                     Dim changed As Integer = upd.ExecuteNonQuery()
                     upd.Dispose()
@@ -50,7 +50,7 @@ Partial Public NotInheritable Class SilaWebRequests
                         If cancelled Then det.Add("reason", "أُلغيت مذكرة الجرد من شاشتها")
                         ' The actor is read from the request's own UserNo through INSERT ...
                         ' SELECT.
-                        SilaStoreRepository.Exec(cn, tx,
+                        VelratoStoreRepository.Exec(cn, tx,
                              "INSERT sila_web.Audit(Actor,Action,EntityID,Detail) " &
                              "SELECT UserNo,@a,CONVERT(nvarchar(100),RequestID),@d FROM sila_web.Request WHERE RequestID=@id",
                              "@a", If(cancelled, "request_cancel", "request_approved_desktop"), "@d", det.ToString(Newtonsoft.Json.Formatting.None), "@id", r("RequestID"))

@@ -141,7 +141,7 @@ Public NotInheritable Class SilaWebSyncCenterService
     ''' match grants both view and manage.
     ''' </summary>
     Private Function IsSecurityAdmin(c As SqlConnection, tx As SqlTransaction) As Boolean
-        Return Convert.ToInt32(SilaStoreRepository.Scalar(c, tx,
+        Return Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx,
             "SELECT COUNT(*) FROM dbo.TblUser u JOIN dbo.TblSecurity s ON s.GroupNo=u.GroupNo WHERE u.UserNo=@u AND ISNULL(s.BarSecurity,0)<>0",
             "@u", Actor), CultureInfo.InvariantCulture) > 0
     End Function
@@ -180,10 +180,10 @@ Public NotInheritable Class SilaWebSyncCenterService
         ' The checks run in order: availability, then the base table, then the admin view. ""
         ' means ready.
         If Not SilaWebAvailability.IsAvailable Then Return "مركز المزامنة متاح في نظام سيلا فقط."
-        If IsDBNull(SilaStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.Request')")) Then
+        If IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.Request')")) Then
             Return "سيلا ويب غير مهيأ لهذه الشركة. شغّله من «إعدادات سيلا ويب» أولًا."
         End If
-        If IsDBNull(SilaStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.v1_admin_requests')")) Then
+        If IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.v1_admin_requests')")) Then
             Return "مركز المزامنة يحتاج تحديث ربط سيلا ويب: اضغط «تشغيل سيلا ويب» في إعدادات سيلا ويب (أو انتظر التحديث التلقائي على الجهاز الرئيسي)."
         End If
         Return ""
@@ -209,7 +209,7 @@ Public NotInheritable Class SilaWebSyncCenterService
 
             Dim search As String = If(filter.Search, "").Trim()
             ' عمود Origin اختياري: يُقرأ حيث وُجد.
-            Dim orig As String = If(IsDBNull(SilaStoreRepository.Scalar(c, Nothing, "SELECT COL_LENGTH(N'sila_web.v1_admin_requests',N'Origin')")), "", ",Origin")
+            Dim orig As String = If(IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT COL_LENGTH(N'sila_web.v1_admin_requests',N'Origin')")), "", ",Origin")
             Dim sql As New StringBuilder()
             sql.Append("SELECT TOP(@max) ").Append(RequestColumns).Append(orig).Append(" FROM sila_web.v1_admin_requests WHERE (@st='' OR State=@st) AND (@u<0 OR UserNo=@u) AND (@k='' OR Kind=@k) ")
             ' @to is an exclusive upper bound and @from is inclusive, so back-to-back ranges never
@@ -266,7 +266,7 @@ Public NotInheritable Class SilaWebSyncCenterService
             ' @max is clamped to 1..MaxRows, so a filter MaxRows of 0 gives 1 and 5000 gives 2000.
             ' @days is clamped to 1..365. @u below zero means all users, which keeps UserNo 0
             ' usable as a real filter value.
-            Using cmd As SqlCommand = SilaStoreRepository.Cmd(c, Nothing, sql.ToString(),
+            Using cmd As SqlCommand = VelratoStoreRepository.Cmd(c, Nothing, sql.ToString(),
                                     "@max", Math.Max(1, Math.Min(MaxRows, filter.MaxRows)),
                                     "@st", If(filter.State, ""),
                                     "@u", filter.UserNo,
@@ -1064,7 +1064,7 @@ Public NotInheritable Class SilaWebSyncCenterService
                 ' contains nothing but digits and commas. If the table does not exist, no rows
                 ' come back and no count session can be batch-approved. A NULL status counts as
                 ' Draft, and deleted sessions are left out.
-                For Each jr As DataRow In SilaStoreRepository.Table(c, Nothing, "IF OBJECT_ID(N'dbo.TblItemJardMemo',N'U') IS NOT NULL SELECT JardSessionID FROM dbo.TblItemJardMemo WHERE JardSessionID IN(" & idList & ") AND ISNULL(Del,0)<>1 AND ISNULL(SessionStatus,N'Draft') IN(N'Draft',N'Approved')").Rows
+                For Each jr As DataRow In VelratoStoreRepository.Table(c, Nothing, "IF OBJECT_ID(N'dbo.TblItemJardMemo',N'U') IS NOT NULL SELECT JardSessionID FROM dbo.TblItemJardMemo WHERE JardSessionID IN(" & idList & ") AND ISNULL(Del,0)<>1 AND ISNULL(SessionStatus,N'Draft') IN(N'Draft',N'Approved')").Rows
                     countApproved.Add(Convert.ToInt64(jr("JardSessionID"), CultureInfo.InvariantCulture))
                 Next
             End If
@@ -1074,7 +1074,7 @@ Public NotInheritable Class SilaWebSyncCenterService
                 ' Actor 0 sees every sheet. Any other actor sees a sheet through a group link from
                 ' their primary group, counted only when GroupNo is above zero, or from any of
                 ' their security-role groups.
-                For Each sr As DataRow In SilaStoreRepository.Table(c, Nothing,
+                For Each sr As DataRow In VelratoStoreRepository.Table(c, Nothing,
                     "SELECT s.SheetID,ISNULL(s.DocumentType,0) DocumentType,CASE WHEN @u=0 OR EXISTS(SELECT 1 FROM dbo.TblGroupAndSheet g WHERE g.SheetID=s.SheetID AND g.GroupNo IN(SELECT u.GroupNo FROM dbo.TblUser u WHERE u.UserNo=@u AND ISNULL(u.GroupNo,0)>0 UNION SELECT r.GroupNo FROM dbo.TblUserSecurityRole r WHERE r.UserNo=@u)) THEN 1 ELSE 0 END Visible FROM dbo.TblSheet s WHERE s.SheetID IN(" & idList & ")", "@u", Actor).Rows
                     docTypeBySheet(CInt(sr("SheetID"))) = CInt(sr("DocumentType"))
                     visibleBySheet(CInt(sr("SheetID"))) = CInt(sr("Visible")) = 1
@@ -1221,10 +1221,10 @@ Public NotInheritable Class SilaWebSyncCenterService
             c.Open()
             ' عمودا CapturedUtc وSeq قد لا يكونان مرفوعين بعد: يُرتَّب بهما حيث وُجدا.
             Dim ordered2 As Boolean = If(captureColumns.HasValue, captureColumns.Value,
-                Not IsDBNull(SilaStoreRepository.Scalar(c, Nothing, "SELECT CASE WHEN COL_LENGTH(N'sila_web.Request',N'CapturedUtc') IS NOT NULL AND COL_LENGTH(N'sila_web.Request',N'Seq') IS NOT NULL THEN 1 END")))
+                Not IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT CASE WHEN COL_LENGTH(N'sila_web.Request',N'CapturedUtc') IS NOT NULL AND COL_LENGTH(N'sila_web.Request',N'Seq') IS NOT NULL THEN 1 END")))
             ' Shift closes sort last so their documents run first. RequestID is the final
             ' tiebreak, which makes the order repeatable when times are equal.
-            Dim table As DataTable = SilaStoreRepository.Table(c, Nothing,
+            Dim table As DataTable = VelratoStoreRepository.Table(c, Nothing,
                 "SELECT r.RequestID FROM sila_web.Request r WHERE r.RequestID IN(" & String.Join(",", names.ToArray()) & ") " &
                 "ORDER BY CASE WHEN r.Kind='shift.close' THEN 1 ELSE 0 END," &
                 If(ordered2, "ISNULL(r.CapturedUtc,r.ReceivedUtc),ISNULL(r.Seq,0),", "") &
@@ -1252,9 +1252,9 @@ Public NotInheritable Class SilaWebSyncCenterService
         Using c As New SqlConnection(ConnectionString)
             c.Open()
             ' With no PosDevice table, the caller still gets the full column set with zero rows.
-            If IsDBNull(SilaStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.PosDevice')")) Then Return EmptyDesktopDevices()
+            If IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.PosDevice')")) Then Return EmptyDesktopDevices()
             ' بلا Kind أو GapCount: لا أجهزة سطح مكتب بعد. بلا DeviceName: الأجهزة بلا أسماء.
-            Dim t As DataTable = SilaStoreRepository.Table(c, Nothing,
+            Dim t As DataTable = VelratoStoreRepository.Table(c, Nothing,
                 "IF COL_LENGTH(N'sila_web.PosDevice',N'Kind') IS NULL OR COL_LENGTH(N'sila_web.PosDevice',N'GapCount') IS NULL SELECT TOP(0) CONVERT(int,0) DeviceCode FROM sila_web.PosDevice " &
                 "ELSE IF COL_LENGTH(N'sila_web.PosDevice',N'DeviceName') IS NULL OR COL_LENGTH(N'sila_web.PosDevice',N'ReferenceAsOfUtc') IS NULL OR OBJECT_ID(N'sila_web.v1_desktop_device_name',N'P') IS NULL " &
                 "EXEC sys.sp_executesql N'SELECT CONVERT(int,d.DeviceCode) DeviceCode,d.DeviceKey,d.UserNo,CONVERT(nvarchar(200),COALESCE(u.UserName,CASE WHEN d.UserNo=0 THEN N''Administrator'' END)) UserName,d.Machine,CONVERT(bigint,ISNULL(d.LastSeq,0)) LastSeq,CONVERT(int,ISNULL(d.GapCount,0)) GapCount,CONVERT(bit,ISNULL(d.Stopped,0)) Stopped,d.StoppedUtc,d.LastSeenUtc,d.CreatedUtc,CONVERT(nvarchar(60),NULL) DeviceName,CONVERT(datetime2(0),NULL) ReferenceSinceUtc,CONVERT(datetime2(0),NULL) ReferenceAsOfUtc,CONVERT(bit,0) NamesReady FROM sila_web.PosDevice d LEFT JOIN dbo.TblUser u ON u.UserNo=d.UserNo WHERE d.Kind=''desktop'' ORDER BY d.DeviceCode' " &
@@ -1319,7 +1319,7 @@ Public NotInheritable Class SilaWebSyncCenterService
             DemandReady(c, Nothing)
             DemandManage(c, Nothing)
             Try
-                SilaStoreRepository.Exec(c, Nothing, "EXEC sila_web.v1_desktop_device_stop @k,@s,@a",
+                VelratoStoreRepository.Exec(c, Nothing, "EXEC sila_web.v1_desktop_device_stop @k,@s,@a",
                     "@k", deviceKey, "@s", stopped, "@a", Actor)
             Catch ex As SqlException When ex.Number = 51702
                 Throw New UnauthorizedAccessException("إيقاف جهاز سطح المكتب واستئنافه للمدير فقط.")
@@ -1385,8 +1385,8 @@ Public NotInheritable Class SilaWebSyncCenterService
             c.Open()
             ' If either the procedure or the table is missing, the list is read-only and every
             ' employee shows as allowed.
-            Dim readOnlyContract As Boolean = IsDBNull(SilaStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.v1_desktop_user_offline',N'P')")) OrElse
-                IsDBNull(SilaStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.DesktopOfflineUser',N'U')"))
+            Dim readOnlyContract As Boolean = IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.v1_desktop_user_offline',N'P')")) OrElse
+                IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.DesktopOfflineUser',N'U')"))
             ' Only UserNo above zero is listed, so Actor 0 and negative actors never appear. A
             ' user with no DesktopOfflineUser row, or with Excluded not 1, is allowed.
             Dim customerEmployeeSql As String =
@@ -1398,7 +1398,7 @@ Public NotInheritable Class SilaWebSyncCenterService
                     "CONVERT(bit,CASE WHEN ISNULL(x.Excluded,0)=1 THEN 0 ELSE 1 END) Allowed " &
                     "FROM dbo.TblUser u LEFT JOIN sila_web.DesktopOfflineUser x ON x.UserNo=u.UserNo " &
                     "WHERE u.UserNo>0 ORDER BY u.UserNo")
-            Dim table As DataTable = SilaStoreRepository.Table(c, Nothing, customerEmployeeSql)
+            Dim table As DataTable = VelratoStoreRepository.Table(c, Nothing, customerEmployeeSql)
             table.ExtendedProperties("ReadOnlyContract") = readOnlyContract
             Return table
         End Using
@@ -1421,14 +1421,14 @@ Public NotInheritable Class SilaWebSyncCenterService
             c.Open()
             DemandReady(c, Nothing)
             DemandManage(c, Nothing)
-            If IsDBNull(SilaStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.v1_desktop_user_offline',N'P')")) Then _
+            If IsDBNull(VelratoStoreRepository.Scalar(c, Nothing, "SELECT OBJECT_ID(N'sila_web.v1_desktop_user_offline',N'P')")) Then _
                 Throw New InvalidOperationException("قائمة موظفي العمل دون اتصال تحتاج تحديث ربط العمل دون اتصال على الجهاز الرئيسي. حدّث البرنامج عليه ثم أعد المحاولة.")
             ' Each pair is its own call with no enclosing transaction. A thrown error stops the
             ' loop with earlier pairs already written. Error 51705 skips only that pair and the
             ' loop continues.
             For Each pair As KeyValuePair(Of Long, Boolean) In changes
                 Try
-                    SilaStoreRepository.Exec(c, Nothing, "EXEC sila_web.v1_desktop_user_offline @u,@a,@x",
+                    VelratoStoreRepository.Exec(c, Nothing, "EXEC sila_web.v1_desktop_user_offline @u,@a,@x",
                         "@u", pair.Key, "@a", pair.Value, "@x", Actor)
                 Catch ex As SqlException When ex.Number = 51702
                     Throw New UnauthorizedAccessException("اختيار موظفي العمل دون اتصال للمدير فقط.")
@@ -1451,13 +1451,13 @@ Public NotInheritable Class SilaWebSyncCenterService
             If Not HasView(c, Nothing) Then Throw New UnauthorizedAccessException("لا تملك صلاحية «مركز المزامنة».")
             ' The row must exist in both the base table and the admin view, otherwise it is
             ' reported as not found.
-            Dim table As DataTable = SilaStoreRepository.Table(c, Nothing,
+            Dim table As DataTable = VelratoStoreRepository.Table(c, Nothing,
                 "SELECT r.RequestID,r.UserNo,v.UserName,r.SessionID,r.Kind,r.State,r.Attempts,r.NextAttemptUtc,r.ReceivedUtc,r.ProcessedUtc,r.CapturedUtc,r.ErrorCode,r.ErrorField,r.ErrorMessage,r.ErrorStack,r.SheetID,r.DocumentID,r.DocumentNo,r.QaidID,r.ResultCode,r.ResultJson,r.OfflineDevice,r.OfflineRef,r.ReplacesRequestID,r.SupersededBy,r.LastActor,r.Payload,v.DocumentState,v.Family " &
                 "FROM sila_web.Request r JOIN sila_web.v1_admin_requests v ON v.RequestID=r.RequestID WHERE r.RequestID=@id", "@id", id)
             If table.Rows.Count <> 1 Then Throw New InvalidOperationException("الطلب غير موجود.")
             ' The audit covers this request, the one it replaced and the one that replaced it.
             ' Blank IDs are passed as "".
-            Dim auditRows As DataTable = SilaStoreRepository.Table(c, Nothing,
+            Dim auditRows As DataTable = VelratoStoreRepository.Table(c, Nothing,
                 "SELECT a.AuditID,a.Actor,CONVERT(nvarchar(200),u.UserName) ActorName,a.Action,a.EntityID,a.AtUtc,a.Detail " &
                 "FROM sila_web.Audit a LEFT JOIN dbo.TblUser u ON u.UserNo=a.Actor " &
                 "WHERE a.EntityID IN(@a,@b,@c) ORDER BY a.AuditID",
@@ -1518,7 +1518,7 @@ Public NotInheritable Class SilaWebSyncCenterService
             Using tx As SqlTransaction = c.BeginTransaction(IsolationLevel.ReadCommitted)
                 DemandReady(c, tx)
                 DemandManage(c, tx)
-                SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.Settings SET WakeRequestedUtc=SYSUTCDATETIME(),WakeRequestedBy=@a WHERE Id=1", "@a", Actor)
+                VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.Settings SET WakeRequestedUtc=SYSUTCDATETIME(),WakeRequestedBy=@a WHERE Id=1", "@a", Actor)
                 Audit(c, tx, "worker_wake", "1", New JObject(New JProperty("by", "desktop")))
                 tx.Commit()
             End Using
@@ -1545,7 +1545,7 @@ Public NotInheritable Class SilaWebSyncCenterService
                 ' State='failed' is repeated in the WHERE as a second guard. Error fields and
                 ' ProcessedUtc are cleared so the row reads as fresh, and NextAttemptUtc is set to
                 ' now.
-                SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.Request SET State='pending',NextAttemptUtc=SYSUTCDATETIME(),ErrorCode=NULL,ErrorField=NULL,ErrorMessage=NULL,ErrorStack=NULL,ProcessedUtc=NULL,LastActor=@a WHERE RequestID=@id AND State='failed'", "@a", Actor, "@id", id)
+                VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.Request SET State='pending',NextAttemptUtc=SYSUTCDATETIME(),ErrorCode=NULL,ErrorField=NULL,ErrorMessage=NULL,ErrorStack=NULL,ProcessedUtc=NULL,LastActor=@a WHERE RequestID=@id AND State='failed'", "@a", Actor, "@id", id)
                 Audit(c, tx, "request_retry", id.ToString(), New JObject(New JProperty("by", "desktop"), New JProperty("kind", kind), New JProperty("user_no", Convert.ToInt64(row("UserNo"), CultureInfo.InvariantCulture)), New JProperty("previous_code", TextOf(row, "ErrorCode"))))
                 tx.Commit()
             End Using
@@ -1564,7 +1564,7 @@ Public NotInheritable Class SilaWebSyncCenterService
         Using c As New SqlConnection(ConnectionString)
             c.Open()
             ' لا ينتظر أكثر من ثلاث ثوانٍ قفلَ العامل على الطلب (1222).
-            SilaStoreRepository.Exec(c, Nothing, "SET LOCK_TIMEOUT 3000")
+            VelratoStoreRepository.Exec(c, Nothing, "SET LOCK_TIMEOUT 3000")
             Try
                 Using tx As SqlTransaction = c.BeginTransaction(IsolationLevel.ReadCommitted)
                     DemandReady(c, tx)
@@ -1574,7 +1574,7 @@ Public NotInheritable Class SilaWebSyncCenterService
                         Throw New InvalidOperationException("الإلغاء للطلب الذي لم يُعالج بعد فقط (الحالة الآن: " & StateLabel(TextOf(row, "State"), False) & ").")
                     ' The cancelled row carries CancelledByAdminCode, so ErrorLabel shows the
                     ' admin-cancel text for it.
-                    SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.Request SET State='cancelled',ErrorCode=@code,ErrorField=NULL,ErrorMessage=@m,ProcessedUtc=SYSUTCDATETIME(),LastActor=@a WHERE RequestID=@id AND State='pending'",
+                    VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.Request SET State='cancelled',ErrorCode=@code,ErrorField=NULL,ErrorMessage=@m,ProcessedUtc=SYSUTCDATETIME(),LastActor=@a WHERE RequestID=@id AND State='pending'",
                         "@code", CancelledByAdminCode, "@m", If(reason <> "", CObj(reason), DBNull.Value), "@a", Actor, "@id", id)
                     Audit(c, tx, "request_cancel", id.ToString(), New JObject(New JProperty("by", "desktop"), New JProperty("kind", TextOf(row, "Kind")), New JProperty("user_no", Convert.ToInt64(row("UserNo"), CultureInfo.InvariantCulture)), New JProperty("reason", reason)))
                     tx.Commit()
@@ -1607,9 +1607,9 @@ Public NotInheritable Class SilaWebSyncCenterService
                 Dim sealed As Boolean = False
                 ' If the Origin column is absent, every request is treated as non-desktop and
                 ' copied without the origin columns.
-                If Not IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT COL_LENGTH(N'sila_web.Request',N'Origin')")) Then
-                    sealed = String.Equals(Convert.ToString(SilaStoreRepository.Scalar(c, tx, "SELECT CONVERT(varchar(10),Origin) FROM sila_web.Request WHERE RequestID=@id", "@id", id), CultureInfo.InvariantCulture), "desktop", StringComparison.Ordinal)
-                    If sealed AndAlso IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT COL_LENGTH(N'sila_web.Request',N'AdminEdited')")) Then _
+                If Not IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT COL_LENGTH(N'sila_web.Request',N'Origin')")) Then
+                    sealed = String.Equals(Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT CONVERT(varchar(10),Origin) FROM sila_web.Request WHERE RequestID=@id", "@id", id), CultureInfo.InvariantCulture), "desktop", StringComparison.Ordinal)
+                    If sealed AndAlso IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT COL_LENGTH(N'sila_web.Request',N'AdminEdited')")) Then _
                         Throw New InvalidOperationException("مركز المزامنة يحتاج تحديث ربط سيلا ويب: اضغط «تشغيل سيلا ويب» في إعدادات سيلا ويب.")
                 End If
                 ' col and sel must stay aligned by position. The literal 1 in sel fills
@@ -1621,7 +1621,7 @@ Public NotInheritable Class SilaWebSyncCenterService
                 ' UTF-16 bytes of the nvarchar payload. The old row gets SupersededBy; failed
                 ' becomes cancelled, and an already cancelled row keeps its state. The wake flag
                 ' is set in the same transaction.
-                SilaStoreRepository.Exec(c, tx,
+                VelratoStoreRepository.Exec(c, tx,
                     "INSERT sila_web.Request(RequestID,UserNo,SessionID,Kind,Payload,PayloadHash,BranchID,ProjectID,OfflineDevice,OfflineRef,CapturedUtc,ReplacesRequestID,LastActor" & col & ") " &
                       "SELECT @n,UserNo,SessionID,Kind,@p,HASHBYTES('SHA2_256',CONVERT(varbinary(max),@p)),BranchID,ProjectID,OfflineDevice,OfflineRef,CapturedUtc,RequestID,@a" & sel & " FROM sila_web.Request WHERE RequestID=@id;" &
                     "UPDATE sila_web.Request SET SupersededBy=@n,State=CASE WHEN State='failed' THEN 'cancelled' ELSE State END,LastActor=@a WHERE RequestID=@id;" &
@@ -1696,7 +1696,7 @@ Public NotInheritable Class SilaWebSyncCenterService
     Private Shared Function LockRow(c As SqlConnection, tx As SqlTransaction, id As Guid) As DataRow
         ' UPDLOCK,ROWLOCK keeps this row locked until the caller's transaction ends. Zero or
         ' several rows raise "not found".
-        Dim t As DataTable = SilaStoreRepository.Table(c, tx,
+        Dim t As DataTable = VelratoStoreRepository.Table(c, tx,
             "SELECT RequestID,UserNo,Kind,State,ErrorCode,OfflineRef,OfflineDevice,SupersededBy FROM sila_web.Request WITH(UPDLOCK,ROWLOCK) WHERE RequestID=@id", "@id", id)
         If t.Rows.Count <> 1 Then Throw New InvalidOperationException("الطلب غير موجود.")
         Return t.Rows(0)
@@ -1705,7 +1705,7 @@ Public NotInheritable Class SilaWebSyncCenterService
     Private Shared Sub DemandReady(c As SqlConnection, tx As SqlTransaction)
         SilaWebAvailability.RequireAvailable()
         ' Only the admin view is probed here. SchemaMessageFor also probes sila_web.Request.
-        If IsDBNull(SilaStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID(N'sila_web.v1_admin_requests')")) Then _
+        If IsDBNull(VelratoStoreRepository.Scalar(c, tx, "SELECT OBJECT_ID(N'sila_web.v1_admin_requests')")) Then _
             Throw New InvalidOperationException("مركز المزامنة يحتاج تحديث ربط سيلا ويب: اضغط «تشغيل سيلا ويب» في إعدادات سيلا ويب.")
     End Sub
 
@@ -1713,7 +1713,7 @@ Public NotInheritable Class SilaWebSyncCenterService
         ' Detail is optional in older schemas. When it exists, the insert goes through
         ' sp_executesql so the outer batch still compiles without the column. Detail is stored as
         ' compact JSON.
-        SilaStoreRepository.Exec(c, tx,
+        VelratoStoreRepository.Exec(c, tx,
             "IF COL_LENGTH(N'sila_web.Audit',N'Detail') IS NULL " &
             "INSERT sila_web.Audit(Actor,Action,EntityID) VALUES(@u,@a,@e) ELSE " &
             "EXEC sys.sp_executesql N'INSERT sila_web.Audit(Actor,Action,EntityID,Detail) VALUES(@u,@a,@e,@d)'," &
@@ -1726,7 +1726,7 @@ Public NotInheritable Class SilaWebSyncCenterService
         Try
             Using c As New SqlConnection(ConnectionString)
                 c.Open()
-                SilaStoreRepository.Exec(c, Nothing, "UPDATE sila_web.Settings SET WakeRequestedUtc=SYSUTCDATETIME(),WakeRequestedBy=@a WHERE Id=1", "@a", Actor)
+                VelratoStoreRepository.Exec(c, Nothing, "UPDATE sila_web.Settings SET WakeRequestedUtc=SYSUTCDATETIME(),WakeRequestedBy=@a WHERE Id=1", "@a", Actor)
             End Using
         Catch ex As SqlException
         End Try

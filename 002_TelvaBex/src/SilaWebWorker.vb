@@ -102,12 +102,12 @@ Public NotInheritable Class SilaWebWorker
                 ' Cached as -1 for unknown, 0 for missing and 1 for present. COL_LENGTH returns
                 ' NULL for a missing column. Each tick's heartbeat refreshes the cache, so a later
                 ' migration is picked up.
-                If wakeColumnReady < 0 Then wakeColumnReady = If(IsDBNull(SilaStoreRepository.Scalar(sql, Nothing, "SELECT COL_LENGTH(N'sila_web.Settings',N'WakeRequestedUtc')")), 0, 1)
+                If wakeColumnReady < 0 Then wakeColumnReady = If(IsDBNull(VelratoStoreRepository.Scalar(sql, Nothing, "SELECT COL_LENGTH(N'sila_web.Settings',N'WakeRequestedUtc')")), 0, 1)
                 If wakeColumnReady = 0 Then Return False
                 ' Literal EXEC keeps the wake check compatible with older
                 ' databases without statically binding this session on the
                 ' optional wake column before the migration has been accepted.
-                Dim requested = SilaStoreRepository.Scalar(sql, Nothing, "EXEC sys.sp_executesql N'SELECT CASE WHEN WakeRequestedUtc IS NULL THEN 0 ELSE 1 END FROM sila_web.Settings WHERE Id=1'")
+                Dim requested = VelratoStoreRepository.Scalar(sql, Nothing, "EXEC sys.sp_executesql N'SELECT CASE WHEN WakeRequestedUtc IS NULL THEN 0 ELSE 1 END FROM sila_web.Settings WHERE Id=1'")
                 Return requested IsNot Nothing AndAlso Not IsDBNull(requested) AndAlso Convert.ToInt32(requested) = 1
             End Using
         Catch sqlError As SqlException
@@ -159,7 +159,7 @@ Public NotInheritable Class SilaWebWorker
             Dim webRoute As Boolean = SilaWebSeats.RouteAllowsWeb()
             ' The conditional UPDATE is a single atomic claim. It succeeds only when no unexpired
             ' lease exists, and the lease lasts two minutes unless renewed.
-            Using cmd = SilaStoreRepository.Cmd(sql, Nothing, "UPDATE sila_web.WorkerLease SET Token=@t,UntilUtc=DATEADD(minute,2,SYSUTCDATETIME()) WHERE Id=1 AND (UntilUtc IS NULL OR UntilUtc<SYSUTCDATETIME())", "@t", ownerToken)
+            Using cmd = VelratoStoreRepository.Cmd(sql, Nothing, "UPDATE sila_web.WorkerLease SET Token=@t,UntilUtc=DATEADD(minute,2,SYSUTCDATETIME()) WHERE Id=1 AND (UntilUtc IS NULL OR UntilUtc<SYSUTCDATETIME())", "@t", ownerToken)
                 If cmd.ExecuteNonQuery() <> 1 Then
                     LastState = "يعمل عامل سيلا ويب على جهاز آخر"
                     Return pollSeconds
@@ -168,7 +168,7 @@ Public NotInheritable Class SilaWebWorker
             lastTickHeldLease = True
             ' Clears the desktop wake flag while holding the lease, so each signal wakes the
             ' holder once. Returns 0 unless both optional columns exist.
-            Using heartbeat = SilaStoreRepository.Cmd(sql, Nothing, "IF COL_LENGTH(N'sila_web.WorkerLease',N'Machine') IS NOT NULL AND COL_LENGTH(N'sila_web.Settings',N'WakeRequestedUtc') IS NOT NULL BEGIN EXEC sys.sp_executesql N'UPDATE sila_web.WorkerLease SET Machine=@m,ProcessKind=@k,LastCycleUtc=SYSUTCDATETIME() WHERE Id=1 AND Token=@t; UPDATE sila_web.Settings SET WakeRequestedUtc=NULL,WakeRequestedBy=NULL WHERE Id=1 AND WakeRequestedUtc IS NOT NULL;',N'@m nvarchar(128),@k varchar(10),@t uniqueidentifier',@m=@m,@k=@k,@t=@t; SELECT 1; END ELSE SELECT 0;", "@m", Environment.MachineName, "@k", If(SilaHeadlessCompanyHost.IsHeadless, "service", "desktop"), "@t", ownerToken)
+            Using heartbeat = VelratoStoreRepository.Cmd(sql, Nothing, "IF COL_LENGTH(N'sila_web.WorkerLease',N'Machine') IS NOT NULL AND COL_LENGTH(N'sila_web.Settings',N'WakeRequestedUtc') IS NOT NULL BEGIN EXEC sys.sp_executesql N'UPDATE sila_web.WorkerLease SET Machine=@m,ProcessKind=@k,LastCycleUtc=SYSUTCDATETIME() WHERE Id=1 AND Token=@t; UPDATE sila_web.Settings SET WakeRequestedUtc=NULL,WakeRequestedBy=NULL WHERE Id=1 AND WakeRequestedUtc IS NOT NULL;',N'@m nvarchar(128),@k varchar(10),@t uniqueidentifier',@m=@m,@k=@k,@t=@t; SELECT 1; END ELSE SELECT 0;", "@m", Environment.MachineName, "@k", If(SilaHeadlessCompanyHost.IsHeadless, "service", "desktop"), "@t", ownerToken)
                 wakeColumnReady = Convert.ToInt32(heartbeat.ExecuteScalar())
             End Using
             Try
@@ -179,7 +179,7 @@ Public NotInheritable Class SilaWebWorker
                     ' releases it.
                     Return 15
                 End If
-                SilaStoreRepository.Exec(sql, Nothing, "UPDATE sila_web.Settings SET LastWorkerUtc=SYSUTCDATETIME() WHERE Id=1")
+                VelratoStoreRepository.Exec(sql, Nothing, "UPDATE sila_web.Settings SET LastWorkerUtc=SYSUTCDATETIME() WHERE Id=1")
                 Dim handled As Integer = 0
                 Dim cashierHandled As Integer = 0
                 For n As Integer = 1 To BatchSize
@@ -241,7 +241,7 @@ Public NotInheritable Class SilaWebWorker
                 End Try
 
                 ' Keep short-lived security/origin caches from growing without bound.
-                SilaStoreRepository.Exec(sql, Nothing, "DELETE TOP(500) FROM sila_web.LoginAttempt WHERE AttemptUtc<DATEADD(day,-90,SYSUTCDATETIME()); " & SessionPurgeSql & " DELETE TOP(500) FROM sila_web.Request WHERE Kind='pos.preview' AND State IN('done','failed','cancelled') AND ReceivedUtc<DATEADD(hour,-1,SYSUTCDATETIME());")
+                VelratoStoreRepository.Exec(sql, Nothing, "DELETE TOP(500) FROM sila_web.LoginAttempt WHERE AttemptUtc<DATEADD(day,-90,SYSUTCDATETIME()); " & SessionPurgeSql & " DELETE TOP(500) FROM sila_web.Request WHERE Kind='pos.preview' AND State IN('done','failed','cancelled') AND ReceivedUtc<DATEADD(hour,-1,SYSUTCDATETIME());")
                 LastState = If(handled = 0, "سيلا ويب يعمل؛ لا طلبات جديدة", "سيلا ويب يعمل؛ عولج " & handled.ToString() & " طلب")
                 ' After a cashier request, this tick and the next three return 1 second. For
                 ' example, fastCyclesLeft goes 3, 2, 1, 0 over the following ticks.
@@ -261,7 +261,7 @@ Public NotInheritable Class SilaWebWorker
                 ' Publish the final state before releasing the lease so
                 ' passive desktop views do not keep presenting stale worker
                 ' state as current after this host exits.
-                SilaStoreRepository.Exec(sql, Nothing, "IF COL_LENGTH(N'sila_web.WorkerLease',N'LastState') IS NOT NULL EXEC sys.sp_executesql N'UPDATE sila_web.WorkerLease SET LastState=@s,LastCycleUtc=SYSUTCDATETIME() WHERE Id=1 AND Token=@t',N'@s nvarchar(300),@t uniqueidentifier',@s=@s,@t=@t; UPDATE sila_web.WorkerLease SET Token=NULL,UntilUtc=NULL WHERE Id=1 AND Token=@t", "@t", ownerToken, "@s", If(LastState, "").Substring(0, Math.Min(300, If(LastState, "").Length)))
+                VelratoStoreRepository.Exec(sql, Nothing, "IF COL_LENGTH(N'sila_web.WorkerLease',N'LastState') IS NOT NULL EXEC sys.sp_executesql N'UPDATE sila_web.WorkerLease SET LastState=@s,LastCycleUtc=SYSUTCDATETIME() WHERE Id=1 AND Token=@t',N'@s nvarchar(300),@t uniqueidentifier',@s=@s,@t=@t; UPDATE sila_web.WorkerLease SET Token=NULL,UntilUtc=NULL WHERE Id=1 AND Token=@t", "@t", ownerToken, "@s", If(LastState, "").Substring(0, Math.Min(300, If(LastState, "").Length)))
             End Try
         End Using
     End Function
@@ -287,7 +287,7 @@ Public NotInheritable Class SilaWebWorker
     Private Shared Sub Renew(c As SqlConnection, lease As Guid, token As CancellationToken)
         SilaWebAvailability.RequireAvailable()
         token.ThrowIfCancellationRequested()
-        Using cmd = SilaStoreRepository.Cmd(c, Nothing, "UPDATE sila_web.WorkerLease SET UntilUtc=DATEADD(minute,2,SYSUTCDATETIME()) WHERE Id=1 AND Token=@t AND UntilUtc>SYSUTCDATETIME() AND EXISTS(SELECT 1 FROM sila_web.Settings WHERE Enabled=1)", "@t", lease)
+        Using cmd = VelratoStoreRepository.Cmd(c, Nothing, "UPDATE sila_web.WorkerLease SET UntilUtc=DATEADD(minute,2,SYSUTCDATETIME()) WHERE Id=1 AND Token=@t AND UntilUtc>SYSUTCDATETIME() AND EXISTS(SELECT 1 FROM sila_web.Settings WHERE Enabled=1)", "@t", lease)
             ' Fails when the token no longer matches, the lease has already expired, or the web
             ' service was disabled meanwhile.
             If cmd.ExecuteNonQuery() <> 1 Then Throw New OperationCanceledException()

@@ -19,7 +19,7 @@ Partial Public NotInheritable Class SilaWebPrints
                                                      pdf As Byte(), fileName As String,
                                                      stamp As SilaAiArtifactAuthority.Snapshot) As Boolean
         Dim shareLinkId = Convert.ToInt64(job("ShareLinkID"), Globalization.CultureInfo.InvariantCulture)
-        If Convert.ToString(SilaStoreRepository.Scalar(c, tx, "SELECT Kind FROM sila_web.ShareLink WHERE ShareLinkID=@l",
+        If Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT Kind FROM sila_web.ShareLink WHERE ShareLinkID=@l",
                                    "@l", shareLinkId), Globalization.CultureInfo.InvariantCulture) <> "statement" Then
             Return False
         End If
@@ -63,7 +63,7 @@ Partial Public NotInheritable Class SilaWebPrints
         ' DELETE runs, so the old lines stay in place. The legacy total columns are set to
         ' NULL and the Financial* columns carry the values. RelayState returns to 'pending'
         ' only if it was already set.
-        SilaStoreRepository.Exec(c, tx, "UPDATE sila_web.ShareLink SET Pdf=@pdf,FileName=@file," &
+        VelratoStoreRepository.Exec(c, tx, "UPDATE sila_web.ShareLink SET Pdf=@pdf,FileName=@file," &
              "FinancialSnapshotReady=1,FinancialSessionID=@session,FinancialAuthorityGeneration=@generation," &
              "FinancialPrivacyGeneration=@privacy,FinancialOpening=@opening,FinancialDebit=@debit," &
              "FinancialCredit=@credit,FinancialClosing=@closing,OpeningBalance=NULL,TotalDebit=NULL," &
@@ -139,7 +139,7 @@ Partial Public NotInheritable Class SilaWebPrints
                     Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "")
                 ' The root is taken from the first settings row by IDNumber. A missing or zero
                 ' root is rejected as not ready.
-                rootId = Convert.ToInt64(SilaStoreRepository.Scalar(connection, transaction,
+                rootId = Convert.ToInt64(VelratoStoreRepository.Scalar(connection, transaction,
                     "SELECT TOP(1) ISNULL([" & columns(rootKind) & "],0) FROM dbo.TblTreeStatic WITH(HOLDLOCK) ORDER BY IDNumber"),
                     Globalization.CultureInfo.InvariantCulture)
                 If rootId <= 0 Then Throw New SilaWebRejection("WEB_REPORT_NOT_READY",
@@ -154,7 +154,7 @@ Partial Public NotInheritable Class SilaWebPrints
         Dim minimumLevel = 0, maximumLevel = 0, hideGroups = debt OrElse treeId = 0
         If treeId > 0 Then
             'Rows are materialized from the exact level band below the root.
-            Dim rootRows = SilaStoreRepository.Table(connection, transaction,
+            Dim rootRows = VelratoStoreRepository.Table(connection, transaction,
                 "SELECT TreeLevel FROM dbo.TblTree WITH(HOLDLOCK) WHERE TreeID=@id AND ISNULL(Del,0)<>1", "@id", treeId)
             If rootRows.Rows.Count <> 1 Then _
                 Throw New SilaWebRejection("WEB_INVALID_ENVELOPE", "الحساب غير موجود.")

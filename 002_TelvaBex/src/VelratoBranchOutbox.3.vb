@@ -11,11 +11,11 @@ Partial Public NotInheritable Class VelratoBranchOutbox
     End Class
     Private NotInheritable Class CardTableSpec
         Public Table, Family, Key, MarkColumn As String
-        Public Fields() As VelratoWebRequests.CardField
+        Public Fields() As SilaWebRequests.CardField
         ''' <summary>
         ''' Defaults to an empty array so it can be enumerated without a Nothing check.
         ''' </summary>
-        Public ExtraFields() As VelratoWebRequests.CardField = {}
+        Public ExtraFields() As SilaWebRequests.CardField = {}
         Public Refused() As String
         Public Extra() As KeyValuePair(Of String, String)
         Public BinaryColumn As String

@@ -117,8 +117,8 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
                                           Optional headerExtras As IDictionary(Of String, Object) = Nothing,
                                           Optional expenses As WebInvoiceExpenses = Nothing,
                                           Optional documentDate As Date? = Nothing,
-                                          Optional commissionRows As List(Of VelratoWebRequests.VelratoWebCommissionRow) = Nothing,
-                                          Optional asserted As VelratoWebRequests.VelratoWebAssertedTotals = Nothing) As VelratoInvoiceEntrySaveResult
+                                          Optional commissionRows As List(Of SilaWebRequests.SilaWebCommissionRow) = Nothing,
+                                          Optional asserted As SilaWebRequests.SilaWebAssertedTotals = Nothing) As VelratoInvoiceEntrySaveResult
         ' Web counterpart of the desktop header save: same invoice table, number table
         ' and header totals. The header is written held (DocumentWait=1) and posted
         ' afterwards when requested.
@@ -229,7 +229,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         End Try
     End Sub
 
-    Private Shared Sub SaveWebCommissionRows(c As SqlConnection, tx As SqlTransaction, result As VelratoInvoiceEntrySaveResult, commissionRows As List(Of VelratoWebRequests.VelratoWebCommissionRow))
+    Private Shared Sub SaveWebCommissionRows(c As SqlConnection, tx As SqlTransaction, result As VelratoInvoiceEntrySaveResult, commissionRows As List(Of SilaWebRequests.SilaWebCommissionRow))
         If commissionRows IsNot Nothing AndAlso commissionRows.Count <> 0 Then
             ' Commission rows require TblFatoraNisba. Without it the request is rejected rather
             ' than silently dropped.

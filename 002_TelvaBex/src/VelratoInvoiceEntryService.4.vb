@@ -11,7 +11,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         result As VelratoInvoiceEntrySaveResult,
         actor As Integer,
         cashBoxId As Integer,
-        asserted As VelratoWebRequests.VelratoWebAssertedTotals,
+        asserted As SilaWebRequests.SilaWebAssertedTotals,
         approvalPending As Boolean,
         tolerant As Boolean,
         Optional headOnly As Boolean = False) As List(Of String)
@@ -101,7 +101,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         c As SqlConnection,
         tx As SqlTransaction,
         result As VelratoInvoiceEntrySaveResult,
-        asserted As VelratoWebRequests.VelratoWebAssertedTotals,
+        asserted As SilaWebRequests.SilaWebAssertedTotals,
         differences As List(Of String),
         approvalPending As Boolean)
 
@@ -178,7 +178,7 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         result As VelratoInvoiceEntrySaveResult,
         ctx As SilaInvoiceApprovalContext,
         lines As List(Of SilaInvoiceQaidLine),
-        asserted As VelratoWebRequests.VelratoWebAssertedTotals,
+        asserted As SilaWebRequests.SilaWebAssertedTotals,
         differences As List(Of String),
         Optional expenseNet As Dictionary(Of Integer, Decimal) = Nothing)
 
@@ -398,8 +398,8 @@ Partial Public NotInheritable Class VelratoInvoiceEntryService
         Optional headerExtras As IDictionary(Of String, Object) = Nothing,
         Optional nativeIds As IList(Of Long) = Nothing,
         Optional expenses As WebInvoiceExpenses = Nothing,
-        Optional commissionRows As List(Of VelratoWebRequests.VelratoWebCommissionRow) = Nothing,
-        Optional asserted As VelratoWebRequests.VelratoWebAssertedTotals = Nothing) As VelratoInvoiceEntrySaveResult
+        Optional commissionRows As List(Of SilaWebRequests.SilaWebCommissionRow) = Nothing,
+        Optional asserted As SilaWebRequests.SilaWebAssertedTotals = Nothing) As VelratoInvoiceEntrySaveResult
 
         If c Is Nothing OrElse tx Is Nothing Then _
             Throw New InvalidOperationException("WEB_TRANSACTION_REQUIRED")

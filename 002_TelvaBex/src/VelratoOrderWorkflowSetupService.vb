@@ -460,7 +460,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
             Return
         End If
         ' Any read failure yields Nothing, which is treated the same as a missing stamp.
-        Dim current As SilaPermissionV2Repository.VelratoRoleProfileLoadResult = TryReadRoleProfile(connection, transaction, group.GroupNo)
+        Dim current As SilaPermissionV2Repository.SilaRoleProfileLoadResult = TryReadRoleProfile(connection, transaction, group.GroupNo)
         If current Is Nothing OrElse current.NativeStamp Is Nothing Then
             ' Without a native profile stamp the role profile cannot be saved here.
             result.PermitApprovalPending.Add(group.GroupName) : Return
@@ -513,13 +513,13 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
             parameters.Add("@g") : parameters.Add(group.GroupNo)
             Exec(connection, transaction, "UPDATE dbo.TblSecurity SET " & String.Join(", ", assignments) & " WHERE GroupNo=@g", parameters.ToArray())
         End If
-        Dim modern As SilaPermissionV2Repository.VelratoRoleProfileLoadResult = TryReadRoleProfile(connection, transaction, group.GroupNo)
+        Dim modern As SilaPermissionV2Repository.SilaRoleProfileLoadResult = TryReadRoleProfile(connection, transaction, group.GroupNo)
         ' Approval is reported as granted only if both approve keys are present when the profile
         ' is read again after saving.
         If modern IsNot Nothing AndAlso modern.EditorAllowedKeys.Contains("inventory.receipt.approve") AndAlso modern.EditorAllowedKeys.Contains("inventory.issue.approve") Then result.PermitApprovalGranted.Add(group.GroupName) Else result.PermitApprovalPending.Add(group.GroupName)
     End Sub
 
-    Private Shared Function TryReadRoleProfile(connection As SqlConnection, transaction As SqlTransaction, groupNo As Long) As SilaPermissionV2Repository.VelratoRoleProfileLoadResult
+    Private Shared Function TryReadRoleProfile(connection As SqlConnection, transaction As SqlTransaction, groupNo As Long) As SilaPermissionV2Repository.SilaRoleProfileLoadResult
         Try
             Return SilaPermissionV2Repository.ReadRoleProfileNative(connection, transaction, groupNo)
         Catch ex As Exception

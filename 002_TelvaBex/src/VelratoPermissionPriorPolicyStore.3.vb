@@ -142,7 +142,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             End Function
     End Sub
 
-    Friend Shared Sub PopulateRoleEditor(result As SilaPermissionV2Repository.VelratoRoleProfileLoadResult,
+    Friend Shared Sub PopulateRoleEditor(result As SilaPermissionV2Repository.SilaRoleProfileLoadResult,
                                          connection As SqlConnection,
                                          transaction As SqlTransaction,
                                          groupNo As Long)

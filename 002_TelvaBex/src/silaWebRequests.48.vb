@@ -63,7 +63,7 @@ Partial Public NotInheritable Class SilaWebRequests
         If dash <= 0 Then Return 0
         ' Among several recorded opens for the same reference, a done one wins over one awaiting
         ' approval, and the newest wins within each state.
-        Dim rv = SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(DocumentID,0) FROM sila_web.Request WHERE Origin='desktop'" +
+        Dim rv = VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(DocumentID,0) FROM sila_web.Request WHERE Origin='desktop'" +
             " AND OfflineDevice=@d AND OfflineRef=@r AND Kind='shift.open'" +
             " AND State IN('done','awaiting_approval') AND ISNULL(DocumentID,0)>0" +
             " ORDER BY CASE WHEN State='done' THEN 0 ELSE 1 END,ReceivedUtc DESC",
@@ -90,7 +90,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' falling through to any other shift.
         If raw <= 0 Then Return 0
         ' The shift must be open and the caller must own it or be an active member of it.
-        Dim n = Convert.ToInt32(SilaStoreRepository.Scalar(c, tx,
+        Dim n = Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx,
             "SELECT COUNT(*) FROM dbo.TblUserShift s" +
             " WHERE s.ShiftID=@s AND ISNULL(s.ShiftStatus,0)=0" +
             " AND (s.UserNo=@u OR EXISTS(SELECT 1 FROM dbo.TblUserShiftMember m" +
@@ -175,13 +175,13 @@ Partial Public NotInheritable Class SilaWebRequests
         If num = "" OrElse num.Length > 50 Then Return
         ' If another shift already holds the number, a typed reason is added and this shift's
         ' ShiftNo is left untouched.
-        If Convert.ToInt32(SilaStoreRepository.Scalar(c, tx,
+        If Convert.ToInt32(VelratoStoreRepository.Scalar(c, tx,
                 "SELECT COUNT(*) FROM dbo.TblUserShift WHERE ShiftNo=@n AND ShiftID<>@s", "@n", num, "@s", shiftId), Globalization.CultureInfo.InvariantCulture) > 0 Then
             reasons.Add(New SilaWebRejection(DesktopNumberUsedCode, "offline.document_no"))
             Return
         End If
         ' The comparison skips the write when the row already holds the same number.
-        SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblUserShift SET ShiftNo=@n WHERE ShiftID=@s AND ISNULL(ShiftNo,N'')<>@n",
+        VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblUserShift SET ShiftNo=@n WHERE ShiftID=@s AND ISNULL(ShiftNo,N'')<>@n",
             "@n", num, "@s", shiftId)
     End Sub
 
@@ -256,7 +256,7 @@ Partial Public NotInheritable Class SilaWebRequests
             End If
             ' JoinOpenShift stamps its own local clock as both join date and join time; the branch's
             ' moment settles BOTH.
-            SilaStoreRepository.Exec(c, tx, "UPDATE dbo.TblUserShiftMember SET JoinDate=@d,JoinTime=@t" +
+            VelratoStoreRepository.Exec(c, tx, "UPDATE dbo.TblUserShiftMember SET JoinDate=@d,JoinTime=@t" +
                 " WHERE ShiftID=@s AND UserNo=@u AND ISNULL(MemberStatus,0)=0",
                 "@d", joinAt.Date, "@t", joinAt.TimeOfDay, "@s", shiftId, "@u", user.UserNo)
         End If
