@@ -183,11 +183,11 @@ Partial Public Class FrmEsalHaraka
             GridView1,
             connString,
             Function() OBJ.SQLconn.ConnectionString,
-            New Dictionary(Of String, SilaNumberKind)(StringComparer.Ordinal) From {
-                {"EsalAlQema", SilaNumberKind.Amount},
-                {"EsalAlkhasm", SilaNumberKind.Amount},
-                {"WelvezoNaqlQema", SilaNumberKind.Amount},
-                {"WelvezoHajezKmia", SilaNumberKind.Quantity}
+            New Dictionary(Of String, VelratoNumberKind)(StringComparer.Ordinal) From {
+                {"EsalAlQema", VelratoNumberKind.Amount},
+                {"EsalAlkhasm", VelratoNumberKind.Amount},
+                {"WelvezoNaqlQema", VelratoNumberKind.Amount},
+                {"WelvezoHajezKmia", VelratoNumberKind.Quantity}
             },
             snap,
             Nothing,

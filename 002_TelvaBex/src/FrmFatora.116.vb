@@ -122,7 +122,7 @@ Partial Public Class FrmFatora
 
             ' Both branches spell out the net total from the first data row. The currency name is
             ' cut at the first "-", so "Name - Code" becomes "Name".
-            Dim numberOverride = readContext.NumberFormats.GetOverride(SilaNumberKind.Amount)
+            Dim numberOverride = readContext.NumberFormats.GetOverride(VelratoNumberKind.Amount)
             If numberOverride.HasValue Then
                 Rpt.Parameters("CharTotal").Value = SilaNumberDisplayHooks.AmountWords(readContext.NumberFormats, GetPrintDecimal(DtPr.Rows(0), "CurrFatoraAlsafy", 0D), GetPrintText(readContext.SavedHeaderRow, "__SilaPrintCurrencyName", "").Split("-"c)(0).Trim(), "جزء", Function(amount, curName, partName) OBJ.NumericStrings(amount, curName, partName))
             Else

@@ -128,20 +128,20 @@ Partial Public Class FrmFatora
         ' Each call receives the "n3" text set earlier as its last argument, so those earlier
         ' assignments must run first.
         Report.Parameters.Item("ProductsMaterialsTotal").Value = SilaNumberOutputOnly.Text(
-            printNumberFormat, SilaNumberKind.Amount, productsMaterialsTotal, Report.Parameters.Item("ProductsMaterialsTotal").Value)
+            printNumberFormat, VelratoNumberKind.Amount, productsMaterialsTotal, Report.Parameters.Item("ProductsMaterialsTotal").Value)
         Report.Parameters.Item("ProductsExpensesTotal").Value = SilaNumberOutputOnly.Text(
-            printNumberFormat, SilaNumberKind.Amount, productsExpensesTotal, Report.Parameters.Item("ProductsExpensesTotal").Value)
+            printNumberFormat, VelratoNumberKind.Amount, productsExpensesTotal, Report.Parameters.Item("ProductsExpensesTotal").Value)
         Report.Parameters.Item("ProductsGrandTotal").Value = SilaNumberOutputOnly.Text(
-            printNumberFormat, SilaNumberKind.Amount, productsGrandTotal, Report.Parameters.Item("ProductsGrandTotal").Value)
+            printNumberFormat, VelratoNumberKind.Amount, productsGrandTotal, Report.Parameters.Item("ProductsGrandTotal").Value)
         Dim expensesTotal = SilaManufacturingPrintData.SumColumn(printData.Expenses, "Amount")
         Report.Parameters.Item("ExpensesTotal").Value = SilaNumberOutputOnly.Text(
-            printNumberFormat, SilaNumberKind.Amount, expensesTotal, Report.Parameters.Item("ExpensesTotal").Value)
+            printNumberFormat, VelratoNumberKind.Amount, expensesTotal, Report.Parameters.Item("ExpensesTotal").Value)
         ' Net, discount note and amount in words are rebuilt only when an amount format override
         ' exists. Otherwise the "n3" text set above stays.
-        If printNumberFormat.GetOverride(SilaNumberKind.Amount).HasValue Then
-            Report.Parameters.Item("RawNet").Value = SilaNumberOutputOnly.Text(printNumberFormat, SilaNumberKind.Amount, netPayable, "") & " " & currencyLabel
+        If printNumberFormat.GetOverride(VelratoNumberKind.Amount).HasValue Then
+            Report.Parameters.Item("RawNet").Value = SilaNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, netPayable, "") & " " & currencyLabel
             If discountTotal <> 0 Then
-                Report.Parameters.Item("RawDiscountNote").Value = " (الإجمالي " & SilaNumberOutputOnly.Text(printNumberFormat, SilaNumberKind.Amount, grossTotal, "") & " - الخصم " & SilaNumberOutputOnly.Text(printNumberFormat, SilaNumberKind.Amount, discountTotal, "") & ")"
+                Report.Parameters.Item("RawDiscountNote").Value = " (الإجمالي " & SilaNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, grossTotal, "") & " - الخصم " & SilaNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, discountTotal, "") & ")"
             End If
             Report.Parameters.Item("CharTotal").Value =
                 SilaNumberDisplayHooks.AmountWords(printNumberFormat, productsGrandTotal,

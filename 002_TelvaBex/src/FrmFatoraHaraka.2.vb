@@ -184,14 +184,14 @@ Partial Public Class FrmFatoraHaraka
                 GridView1,
                 connectionString,
                 Function() TelvaBexModule.OBJ.SQLconn.ConnectionString,
-                New Dictionary(Of String, SilaNumberKind)(StringComparer.Ordinal) From {
-                    {"FatoraTotal", SilaNumberKind.Amount},
-                    {"FatoraAlkhasm", SilaNumberKind.Amount},
-                    {"FatoraAlsafy", SilaNumberKind.Amount},
-                    {"MandobQema", SilaNumberKind.Amount},
-                    {"FatoraRebah", SilaNumberKind.Amount},
-                    {"FatoraAlmadfo", SilaNumberKind.Amount},
-                    {"FatoraAlbaqy", SilaNumberKind.Amount}
+                New Dictionary(Of String, VelratoNumberKind)(StringComparer.Ordinal) From {
+                    {"FatoraTotal", VelratoNumberKind.Amount},
+                    {"FatoraAlkhasm", VelratoNumberKind.Amount},
+                    {"FatoraAlsafy", VelratoNumberKind.Amount},
+                    {"MandobQema", VelratoNumberKind.Amount},
+                    {"FatoraRebah", VelratoNumberKind.Amount},
+                    {"FatoraAlmadfo", VelratoNumberKind.Amount},
+                    {"FatoraAlbaqy", VelratoNumberKind.Amount}
                 },
                 reportNumbers,
                 Nothing,

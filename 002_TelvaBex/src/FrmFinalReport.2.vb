@@ -27,7 +27,7 @@ Partial Public Class FrmFinalReport
         _statementContext = context
         ' "n3" is used only when the snapshot resolves no amount format. The same string is kept
         ' for print, export and design so their output matches the grids.
-        _statementAmountFormat = resultNumberSnapshot.ResolveFormat(SilaNumberKind.Amount, "n3")
+        _statementAmountFormat = resultNumberSnapshot.ResolveFormat(VelratoNumberKind.Amount, "n3")
 
         TradingSides.Display(result, SilaFinalAccountsStatement.Trading, _statementAmountFormat)
         IncomeSides.Display(result, SilaFinalAccountsStatement.ProfitAndLoss, _statementAmountFormat)

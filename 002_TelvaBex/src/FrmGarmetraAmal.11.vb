@@ -312,7 +312,7 @@ Partial Public Class FrmGarmetraAmal
                     }
                     ' With an amount override active, all three totals in words are rebuilt from
                     ' the exact decimals. The parsed text values are not used in that case.
-                    If printNumberSnapshot.GetOverride(SilaNumberKind.Amount) IsNot Nothing Then
+                    If printNumberSnapshot.GetOverride(VelratoNumberKind.Amount) IsNot Nothing Then
                         ' This stays 0 when there are no item rows, matching the earlier fallback.
                         Dim amountCapture As Decimal = Nothing
                         If ds.Tables("Dt1").Rows.Count > 0 Then amountCapture = SilaNumberOutputOnly.DecimalField(ds.Tables("Dt1").Rows(0), "__Number_CurrFatoraTotal")
@@ -424,7 +424,7 @@ Partial Public Class FrmGarmetraAmal
                         {"AltahmelQema", OBJ.ToDec(AltahmelQema.Text)},
                         {"GarmetraAmalTahmelValue", OBJ.ToDec(GarmetraAmalTahmelValue.Text)}
                     }
-                    If printNumberSnapshot.GetOverride(SilaNumberKind.Amount) IsNot Nothing Then
+                    If printNumberSnapshot.GetOverride(VelratoNumberKind.Amount) IsNot Nothing Then
                         Dim amountCapture As Decimal = Nothing
                         If ds.Tables("Dt1").Rows.Count > 0 Then amountCapture = SilaNumberOutputOnly.DecimalField(ds.Tables("Dt1").Rows(0), "__Number_CurrFatoraTotal")
                         rpt.Parameters("CharTotal").Value = SilaNumberDisplayHooks.AmountWords(printNumberSnapshot, amountCapture, SysCurrName, "جزء", Function(v As Decimal, c As String, p As String) OBJ.NumericStrings(v, c, p))

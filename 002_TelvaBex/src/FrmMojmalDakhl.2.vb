@@ -94,7 +94,7 @@ Partial Public Class FrmMojmalDakhl
                 model.AddLine("على مستوى الفواتير").AddMetric(
                     "مبالغ غير موزعة على الأصناف",
                     invoiceLevelUnallocated, "N3").NumberKind =
-                    SilaNumberKind.Amount
+                    VelratoNumberKind.Amount
             End If
 
             ' Period expenses are a separate line and are not subtracted from invoice profit. The
@@ -103,7 +103,7 @@ Partial Public Class FrmMojmalDakhl
             If _hasPeriodExpenses Then
                 model.AddLine("مصروفات الفترة الأخرى").AddMetric(
                     "عدا خصومات وعمولات الفواتير",
-                    _periodExpenses, "N3").NumberKind = SilaNumberKind.Amount
+                    _periodExpenses, "N3").NumberKind = VelratoNumberKind.Amount
                 model.AddLine(
                     "مصروفات الفترة معروضة منفصلة ولم تخصم من ربح " _
                     & "الفواتير؛ لا تتبع فلاتر الأصناف")
@@ -171,14 +171,14 @@ Partial Public Class FrmMojmalDakhl
             _reportNumberGrid = SilaNumberDisplayHooks.AttachGridCaptured(
                 Me, GridView1, formattingConnString,
                 Function() OBJ.SQLconn.ConnectionString,
-                New Dictionary(Of String, SilaNumberKind)(
+                New Dictionary(Of String, VelratoNumberKind)(
                     StringComparer.Ordinal) From {
-                        {"Kmia", SilaNumberKind.Quantity},
-                        {"Sar", SilaNumberKind.Amount},
-                        {"KmiaCost", SilaNumberKind.Amount},
-                        {"MandobQema", SilaNumberKind.Amount},
-                        {"AllocatedDiscountBase", SilaNumberKind.Amount},
-                        {"Alrebah", SilaNumberKind.Amount}},
+                        {"Kmia", VelratoNumberKind.Quantity},
+                        {"Sar", VelratoNumberKind.Amount},
+                        {"KmiaCost", VelratoNumberKind.Amount},
+                        {"MandobQema", VelratoNumberKind.Amount},
+                        {"AllocatedDiscountBase", VelratoNumberKind.Amount},
+                        {"Alrebah", VelratoNumberKind.Amount}},
                 profitFooterNumbers, Nothing, Nothing)
         End If
     End Sub

@@ -204,7 +204,7 @@ Partial Public Class FrmSecurity
                 Next
 
                 Dim resourceKey = Convert.ToString(row("ResourceKey"))
-                Dim resourceScope As VelratoPermissionDataScope = VelratoPermissionDataScope.Own
+                Dim resourceScope As SilaPermissionDataScope = SilaPermissionDataScope.Own
                 ' A stored scope wins. Otherwise a row that already has a ScopeMode gets 3 or 1
                 ' from LegacyShowAllForEditor. A row whose ScopeMode is DBNull stays DBNull.
                 If resourceKey <> String.Empty AndAlso
@@ -401,8 +401,8 @@ Partial Public Class FrmSecurity
         Return definitions.Count > 0 AndAlso definitions.All(Function(item) item.BackfillVersion = 1002)
     End Function
 
-    Private Function CollectPermissionV2Scopes() As Dictionary(Of String, VelratoPermissionDataScope)
-        Dim result As New Dictionary(Of String, VelratoPermissionDataScope)(StringComparer.OrdinalIgnoreCase)
+    Private Function CollectPermissionV2Scopes() As Dictionary(Of String, SilaPermissionDataScope)
+        Dim result As New Dictionary(Of String, SilaPermissionDataScope)(StringComparer.OrdinalIgnoreCase)
         For Each row As DataRow In PermissionTreeData.Rows
             Dim resourceKey = Convert.ToString(row("ResourceKey")).Trim()
             ' Page rows (ParentID=0) and bridge resources are skipped. For a resource key repeated
@@ -412,13 +412,13 @@ Partial Public Class FrmSecurity
                 Dim uiScope = CInt(OBJ.ToDec(row("ScopeMode"), Nothing))
                 ' Any value outside 1–3 is stored as 1.
                 If uiScope < 1 OrElse uiScope > 3 Then uiScope = 1
-                result(resourceKey) = CType(uiScope, VelratoPermissionDataScope)
+                result(resourceKey) = CType(uiScope, SilaPermissionDataScope)
             End If
         Next
         ' Full-grant resources are applied after the loop, so All overrides whatever the rows
         ' hold.
         For Each fullKey In FullGrantUnavailableScopeResources()
-            result(fullKey) = VelratoPermissionDataScope.All
+            result(fullKey) = SilaPermissionDataScope.All
         Next
         Return result
     End Function

@@ -63,9 +63,9 @@ Partial Public Class FrmShiftAnalysis
         Dim qtyTotal As Decimal = itemsTable.AsEnumerable().Sum(Function(r) CDec(TelvaBex.OBJ.ToDec(r("__Legacy_C6"), Nothing)))
         ' Positions 6 and 8 line up with the quantity and total headers; every other total cell
         ' stays blank.
-        totalsValues(6) = SilaNumberOutputOnly.Text(_shiftNumberOutput, SilaNumberKind.Quantity, qtyTotal, CStr(TelvaBex.OBJ.ToDec(qtyTotal, "n3")))
+        totalsValues(6) = SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Quantity, qtyTotal, CStr(TelvaBex.OBJ.ToDec(qtyTotal, "n3")))
         Dim netTotal As Decimal = itemsTable.AsEnumerable().Sum(Function(r) CDec(TelvaBex.OBJ.ToDec(r("__Legacy_C8"), Nothing)))
-        totalsValues(8) = SilaNumberOutputOnly.Text(_shiftNumberOutput, SilaNumberKind.Amount, netTotal, CStr(TelvaBex.OBJ.ToDec(netTotal, "n3")))
+        totalsValues(8) = SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, netTotal, CStr(TelvaBex.OBJ.ToDec(netTotal, "n3")))
         AddAllDetailsRow(dt, "Total", totalsValues)
     End Sub
 
@@ -155,9 +155,9 @@ Partial Public Class FrmShiftAnalysis
         ' Totals come from the raw "__Legacy_" columns, as in AddAllDetailsFatoraItemsRows, not
         ' from the printed strings.
         Dim qtyTotal As Decimal = fatoraDetailsTable.AsEnumerable().Sum(Function(r) CDec(TelvaBex.OBJ.ToDec(r("__Legacy_C6"), Nothing)))
-        totalsValues(6) = SilaNumberOutputOnly.Text(_shiftNumberOutput, SilaNumberKind.Quantity, qtyTotal, CStr(TelvaBex.OBJ.ToDec(qtyTotal, "n3")))
+        totalsValues(6) = SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Quantity, qtyTotal, CStr(TelvaBex.OBJ.ToDec(qtyTotal, "n3")))
         Dim netTotal As Decimal = fatoraDetailsTable.AsEnumerable().Sum(Function(r) CDec(TelvaBex.OBJ.ToDec(r("__Legacy_C8"), Nothing)))
-        totalsValues(8) = SilaNumberOutputOnly.Text(_shiftNumberOutput, SilaNumberKind.Amount, netTotal, CStr(TelvaBex.OBJ.ToDec(netTotal, "n3")))
+        totalsValues(8) = SilaNumberOutputOnly.Text(_shiftNumberOutput, VelratoNumberKind.Amount, netTotal, CStr(TelvaBex.OBJ.ToDec(netTotal, "n3")))
         AddDesignedReportRow(dt, sectionTitle, "Total", totalsValues)
     End Sub
 

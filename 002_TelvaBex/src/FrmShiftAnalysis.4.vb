@@ -11,7 +11,7 @@ Partial Public Class FrmShiftAnalysis
         ' Empty legacy text is returned unchanged, and only fields listed in ShiftNumberFields get
         ' number formatting.
         If oldValue = "" Then Return oldValue
-        Dim kind As SilaNumberKind
+        Dim kind As VelratoNumberKind
         If Not ShiftNumberFields(view).TryGetValue(column.FieldName, kind) Then Return oldValue
         Dim row = view.GetDataRow(handle)
         Dim rawColumn = "__Number_" & column.FieldName
@@ -22,7 +22,7 @@ Partial Public Class FrmShiftAnalysis
     End Function
 
     Private Function ShiftPrintTotal(view As DevExpress.XtraGrid.Views.Grid.GridView, field As String, total As Decimal, legacy As String) As String
-        Dim kind As SilaNumberKind
+        Dim kind As VelratoNumberKind
         ' Fields without a number kind keep the legacy total text.
         If Not ShiftNumberFields(view).TryGetValue(field, kind) Then Return legacy
         Return SilaNumberOutputOnly.Text(_shiftNumberOutput, kind, total, legacy)

@@ -312,6 +312,6 @@ Partial Public Class FrmTreeHaraka
     Private Shared Function StatementPrintAmountText(ByVal formats As VelratoNumberFormat.Snapshot, ByVal raw As Object, ByVal legacy As String) As String
         Dim formatted As String = Nothing
         ' The legacy text is used whenever the snapshot cannot format the value as an amount.
-        Return If(formats.TryFormatValue(SilaNumberKind.Amount, raw, formatted), formatted, legacy)
+        Return If(formats.TryFormatValue(VelratoNumberKind.Amount, raw, formatted), formatted, legacy)
     End Function
 End Class

@@ -158,7 +158,7 @@ Partial Public Class FrmTreeHaraka
     Private Shared Function DrawFatoraPrintCell(graph As BrickGraphics, text As String, rect As RectangleF, font As Font, backColor As Color, align As StringAlignment) As TextBrick
         Return graph.DrawBrick(Of TextBrick)(CreateFatoraPrintCell(text, rect, font, backColor, align), rect)
     End Function
-    Private Shared Function FatoraPrintNumber(formats As VelratoNumberFormat.Snapshot, kind As SilaNumberKind, value As Object) As String
+    Private Shared Function FatoraPrintNumber(formats As VelratoNumberFormat.Snapshot, kind As VelratoNumberKind, value As Object) As String
         Dim text As String = Nothing
         ' Without a snapshot, or when it cannot format the kind, the value falls back to three
         ' decimals in the current culture. Nothing gives 0.000.
@@ -178,9 +178,9 @@ Partial Public Class FrmTreeHaraka
     End Function
     Private Shared Function FatoraDetailCellText(formats As VelratoNumberFormat.Snapshot, column As GridColumn, detailRow As DataRow) As String
         Select Case column.FieldName
-            Case "FatoraKmia", "Altol", "Alard", "Aladad" : Return FatoraPrintNumber(formats, SilaNumberKind.Quantity, detailRow(column.FieldName))
-            Case "Sar" : Return FatoraPrintNumber(formats, SilaNumberKind.Price, detailRow(column.FieldName))
-            Case "Sum" : Return FatoraPrintNumber(formats, SilaNumberKind.Amount, detailRow(column.FieldName))
+            Case "FatoraKmia", "Altol", "Alard", "Aladad" : Return FatoraPrintNumber(formats, VelratoNumberKind.Quantity, detailRow(column.FieldName))
+            Case "Sar" : Return FatoraPrintNumber(formats, VelratoNumberKind.Price, detailRow(column.FieldName))
+            Case "Sum" : Return FatoraPrintNumber(formats, VelratoNumberKind.Amount, detailRow(column.FieldName))
             Case Else : Return Convert.ToString(detailRow(column.FieldName))
         End Select
     End Function

@@ -194,13 +194,13 @@ Partial Public Class FrmWhatsAppCenter
                 Return
             End If
 
-            ' Processing and Prepared allow pause and cancel, Paused allows resume and cancel, and
+            ' Active and Pending allow pause and cancel, Paused allows resume and cancel, and
             ' every other status allows none.
             Select Case batch.Status
-                Case SilaWhatsAppBatchStatus.Processing, SilaWhatsAppBatchStatus.Prepared
+                Case VelratoWhatsAppBatchStatus.Active, VelratoWhatsAppBatchStatus.Pending
                     SetRail(BtnQueuePause, True)
                     SetRail(BtnQueueCancel, True)
-                Case SilaWhatsAppBatchStatus.Paused
+                Case VelratoWhatsAppBatchStatus.Paused
                     SetRail(BtnQueueResume, True)
                     SetRail(BtnQueueCancel, True)
             End Select

@@ -555,21 +555,21 @@ Partial Public Class FrmWhatsAppCenter
                 "لا توجد جلسة واتساب بعد. اطلب من مدير النظام إنشاءها.")
         End If
         Select Case state.SessionStatus
-            Case VelratoWhatsAppSessionStatus.Connected
+            Case SilaWhatsAppSessionStatus.Connected
                 Return "متصل وجاهز للإرسال."
-            Case VelratoWhatsAppSessionStatus.NeedScan
+            Case SilaWhatsAppSessionStatus.NeedScan
                 Return If(isAdministrator,
                     "امسح رمز QR من واتساب لإكمال الربط.",
                     "الجلسة بانتظار مسح رمز الربط. اطلب من مدير النظام إكمال الربط.")
-            Case VelratoWhatsAppSessionStatus.Connecting,
-                 VelratoWhatsAppSessionStatus.NeedPasskey
+            Case SilaWhatsAppSessionStatus.Connecting,
+                 SilaWhatsAppSessionStatus.NeedPasskey
                 Return "جارٍ إكمال الاتصال. انتظر قليلًا ثم اضغط «تحديث الحالة»."
-            Case VelratoWhatsAppSessionStatus.LoggedOut,
-                 VelratoWhatsAppSessionStatus.Expired
+            Case SilaWhatsAppSessionStatus.LoggedOut,
+                 SilaWhatsAppSessionStatus.Expired
                 Return If(isAdministrator,
                     "انتهت الجلسة. اضغط «عرض QR» لإعادة الربط.",
                     "انتهت الجلسة. اطلب من مدير النظام إعادة ربطها.")
-            Case VelratoWhatsAppSessionStatus.Disconnected
+            Case SilaWhatsAppSessionStatus.Disconnected
                 Return If(isAdministrator,
                     "الجلسة غير متصلة. اضغط «عرض QR» لإعادة الاتصال.",
                     "الجلسة غير متصلة. اطلب من مدير النظام إعادة الاتصال.")

@@ -58,7 +58,7 @@ Partial Public Class FrmWhatsAppCenter
             Dim worker = VelratoWhatsAppApplicationWorkerHost.EnsureStarted()
 
             ' ── Phase 5: Connect the session to WhatsApp if not already connected ───────
-            If linked.Status = VelratoWhatsAppSessionStatus.Connected Then
+            If linked.Status = SilaWhatsAppSessionStatus.Connected Then
                 ShowQrPayload(Nothing)
                 SetStatus(If(worker.IsRunning, "تم ربط الجلسة وهي متصلة وجاهزة للإرسال.", worker.UserMessageArabic))
             Else
@@ -70,7 +70,7 @@ Partial Public Class FrmWhatsAppCenter
                 ' The connection result may be Nothing. Passing Nothing matches the
                 ' already-connected branch.
                 ShowQrPayload(connection?.QrPayload)
-                SetStatus(If(connection IsNot Nothing AndAlso connection.Status = VelratoWhatsAppSessionStatus.Connected,
+                SetStatus(If(connection IsNot Nothing AndAlso connection.Status = SilaWhatsAppSessionStatus.Connected,
                     "تم ربط الجلسة وهي متصلة وجاهزة للإرسال.",
                     "تم ربط الجلسة. امسح رمز QR الظاهر في هذه الصفحة لإكمال الاتصال."))
             End If

@@ -607,7 +607,7 @@ Partial Public Class FrmWhatsAppCenter
                 If dialog.ShowDialog(Me) <> DialogResult.OK Then Return
                 recipientResult = dialog.CommitResult
             End Using
-            If recipientResult.Action = SilaWhatsAppDialogCommitAction.None Then Exit While
+            If recipientResult.Action = VelratoWhatsAppDialogCommitAction.Cancel Then Exit While
 
             Try
                 Dim recipient As SilaWhatsAppRecipientEditModel = recipientResult.Model
@@ -615,7 +615,7 @@ Partial Public Class FrmWhatsAppCenter
                     SilaWhatsAppCenterPresenter.AddManualRecipient(AllBulkRows(), recipient.Name, recipient.Phone, Math.Max(0L, preferredAccountId))
                 AssignBulkImportResult(result)
                 BindBulkRows()
-                hasMoreRecipients = (recipientResult.Action = SilaWhatsAppDialogCommitAction.SaveAndAddAnother)
+                hasMoreRecipients = (recipientResult.Action = VelratoWhatsAppDialogCommitAction.SaveAndAddAnother)
             Catch ex As Exception
                 ShowSafeError("تعذر إضافة المستلم اليدوي.", SafeOperationCode(ex, "WA_MANUAL_RECIPIENT_FAILED"))
                 ' The first failure stops the loop without opening another editor.

@@ -77,7 +77,7 @@ Partial Public Class FrmWhatsAppCenter
             lines.Add("تنبيه: هذه الجلسة مربوطة أيضًا بجهاز آخر في هذه الشركة.")
         End If
 
-        If preview.Status <> VelratoWhatsAppSessionStatus.Connected Then
+        If preview.Status <> SilaWhatsAppSessionStatus.Connected Then
             lines.Add("بعد الربط يظهر رمز QR لتمسحه من الهاتف.")
         End If
 

@@ -703,16 +703,16 @@ Public NotInheritable Class SilaAiDocumentSender
                     "@id", Guid.Parse(p.Token), "@u", p.UserNo, "@kind", SourceKind(p), "@source", SourceIdentity(p)).Rows
             If rows.Count = 0 Then Return Nothing
             ' Statuses not listed here are reported as still queued, with no new send created.
-            Dim status = CType(Convert.ToInt32(rows(0)(0), CultureInfo.InvariantCulture), SilaWhatsAppJobStatus)
+            Dim status = CType(Convert.ToInt32(rows(0)(0), CultureInfo.InvariantCulture), VelratoWhatsAppJobStatus)
             Dim text As String
             Select Case status
-                Case SilaWhatsAppJobStatus.Accepted
+                Case VelratoWhatsAppJobStatus.Accepted
                     text = "قبلت خدمة واتساب الرسالة؛ تابع حالة التسليم من المركز."
-                Case SilaWhatsAppJobStatus.Failed
+                Case VelratoWhatsAppJobStatus.Failed
                     text = "فشل الإرسال السابق؛ راجع السبب وإعادة المحاولة من مركز واتساب."
-                Case SilaWhatsAppJobStatus.Cancelled
+                Case VelratoWhatsAppJobStatus.Cancelled
                     text = "أُلغي طلب الإرسال السابق."
-                Case SilaWhatsAppJobStatus.UnknownOutcome
+                Case VelratoWhatsAppJobStatus.UnknownOutcome
                     text = "نتيجة الإرسال السابق غير مؤكدة؛ لم يُنشأ إرسال مكرر."
                 Case Else
                     text = "الرسالة موجودة في طابور واتساب؛ لم يُنشأ إرسال مكرر."

@@ -1506,7 +1506,7 @@ Public NotInheritable Class SilaFinalReportService
                             Dim amount As Decimal
                             If Decimal.TryParse(ledgerRow.Cells(index), NumberStyles.Number Or NumberStyles.AllowExponent, CultureInfo.InvariantCulture, amount) Then
                                 Dim formatted As String = Nothing
-                                If numberFormat IsNot Nothing AndAlso numberFormat.TryFormatValue(SilaNumberKind.Amount, amount, formatted) Then
+                                If numberFormat IsNot Nothing AndAlso numberFormat.TryFormatValue(VelratoNumberKind.Amount, amount, formatted) Then
                                     ledgerRow.Cells(index) = formatted
                                 Else
                                     ledgerRow.Cells(index) = amount.ToString("N3", CultureInfo.InvariantCulture)

@@ -7,7 +7,7 @@ Public NotInheritable Class SilaInventoryReportFooterMetric
     ''' Three decimals by default. AddMetric always overwrites this with the format it receives.
     ''' </summary>
     Public Property Format As String = "0.000"
-    Public Property NumberKind As SilaNumberKind?
+    Public Property NumberKind As VelratoNumberKind?
     Public ReadOnly Property DisplayText As String
         Get
             ' Produces "Caption: value", with the value formatted by FormatDecimal.

@@ -494,12 +494,12 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         Dim totals As XRTable = CreateMetaTable()
         totals.LocationF = New PointFloat(270, 12)
         totals.WidthF = 250
-        AddTotalRow(totals, "الإجمالي", NumberText(numberFormats, SilaNumberKind.Amount, total))
-        AddTotalRow(totals, "الخصم", NumberText(numberFormats, SilaNumberKind.Amount, discount))
-        AddTotalRow(totals, "الصافي", NumberText(numberFormats, SilaNumberKind.Amount, net), True)
+        AddTotalRow(totals, "الإجمالي", NumberText(numberFormats, VelratoNumberKind.Amount, total))
+        AddTotalRow(totals, "الخصم", NumberText(numberFormats, VelratoNumberKind.Amount, discount))
+        AddTotalRow(totals, "الصافي", NumberText(numberFormats, VelratoNumberKind.Amount, net), True)
         footer.Controls.Add(totals)
 
-        Dim amountLabel = CreateLabel("القيمة بالحروف: " & NumberText(numberFormats, SilaNumberKind.Amount, net), 0, 22, 250, 28, 9, False, TextAlignment.MiddleRight)
+        Dim amountLabel = CreateLabel("القيمة بالحروف: " & NumberText(numberFormats, VelratoNumberKind.Amount, net), 0, 22, 250, 28, 9, False, TextAlignment.MiddleRight)
         footer.Controls.Add(amountLabel)
 
         Dim signatureLabel = CreateLabel("التوقيع والختم", 0, 76, 180, 28, 9, False, TextAlignment.MiddleCenter)
@@ -536,9 +536,9 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
                 ReadText(row, "ItemId"),
                 ReadText(row, "ItemName"),
                 ReadText(row, "UnitName"),
-                NumberText(numberFormats, SilaNumberKind.Quantity, ReadDecimal(row, "Quantity")),
-                NumberText(numberFormats, SilaNumberKind.Price, ReadDecimal(row, "UnitPrice")),
-                NumberText(numberFormats, SilaNumberKind.Amount, ReadDecimal(row, "LineTotal")))
+                NumberText(numberFormats, VelratoNumberKind.Quantity, ReadDecimal(row, "Quantity")),
+                NumberText(numberFormats, VelratoNumberKind.Price, ReadDecimal(row, "UnitPrice")),
+                NumberText(numberFormats, VelratoNumberKind.Amount, ReadDecimal(row, "LineTotal")))
         Next
 
         Return table
@@ -854,7 +854,7 @@ Public NotInheritable Class SilaInvoiceDetailPdfExporter
         Next
     End Sub
 
-    Private Shared Function NumberText(formats As VelratoNumberFormat.Snapshot, kind As SilaNumberKind, value As Decimal) As String
+    Private Shared Function NumberText(formats As VelratoNumberFormat.Snapshot, kind As VelratoNumberKind, value As Decimal) As String
         Dim result As String = Nothing
         ' When the snapshot has no format for the kind, N3 with the invariant culture is used.
         ' For example, 1234.5 gives "1,234.500".

@@ -24,9 +24,9 @@ Public NotInheritable Class SilaNumberGlobalHooks
     Private Shared _branchRetryUtc As DateTime
     Private Shared _branchFormatRevision As Long
     Private Shared ReadOnly BranchSnapshotLock As New Object
-    Private Shared _fields As Dictionary(Of String, SilaNumberKind)
+    Private Shared _fields As Dictionary(Of String, VelratoNumberKind)
 
-    Public Shared ReadOnly Property Fields As IDictionary(Of String, SilaNumberKind)
+    Public Shared ReadOnly Property Fields As IDictionary(Of String, VelratoNumberKind)
         Get
             If _fields Is Nothing Then _fields = BuildFields()
             Return _fields
@@ -38,20 +38,20 @@ Public NotInheritable Class SilaNumberGlobalHooks
     ''' Amount list is skipped because "Total" is already there, and ItemMelsavel stays Quantity. The
     ''' ContainsKey check stops Dictionary.Add from throwing on such duplicates.
     ''' </summary>
-    Private Shared Function BuildFields() As Dictionary(Of String, SilaNumberKind)
-        Dim result As New Dictionary(Of String, SilaNumberKind)(StringComparer.OrdinalIgnoreCase)
-        Dim add = Sub(kind As SilaNumberKind, names As String)
+    Private Shared Function BuildFields() As Dictionary(Of String, VelratoNumberKind)
+        Dim result As New Dictionary(Of String, VelratoNumberKind)(StringComparer.OrdinalIgnoreCase)
+        Dim add = Sub(kind As VelratoNumberKind, names As String)
                       For Each raw In names.Split(","c)
                           Dim name = raw.Trim()
                           If name.Length > 0 AndAlso Not result.ContainsKey(name) Then result.Add(name, kind)
                       Next
                   End Sub
-        add(SilaNumberKind.Quantity, "Kmia,KmiaShra,KmiaPay,FatoraKmia,UnitKmia,ItemKmia,ItemKmiaGift,MaxUnitKmia,DisplayMaxUnitKmia,EnterKmia,BookKmia,KmiaJard,MontajKmia,PhysicalKmia,WelvezoHajezKmia,SerialKmiaShra,SerialKmiaPay,Quantity,SalesQuantity,PresQuantity,ItemMelsavel,StoreMelsavel,SlahiaMelsavel,UnitMelsavel,Melsavel,ItemMelsavelLow,FatoraKmia_Mardod,OriginalBookKmia,RolledPhysicalKmia,LedgerKmiaAtCount,JardRawCountKmia,JardBookKmiaAtCount,MovementAfterCount,JardMovementAfterCount,ManualSalesQuantity,ActualBaseQuantity,PlannedBaseQuantity,RecipeRawQuantity,RecipeOutputBaseQuantity,WageQuantity,ManualWageQuantity,PieceCount,QtyPerDay,SumKmia,TotalKmia,MelsavelKmia,KmiaBefore,KmiaAfter,Aladad,Altol,Alard,Alertefa,ItemAladad,ItemAltol,ItemAlard,ItemAlertefa,TotalPCs,FatoraPCs,ItemCount,KmiaTotal,TotalQuantity,Weight,Area,Volume")
-        add(SilaNumberKind.Price, "Sar,CurrSar,ItemSar,ItemSarJ,ItemSarJJ,ItemSarPay,ItemSarPayJ,UnitSar,DocSar,SellingPrice,Sar_Mardod,EstimatedUnitPrice,itm_sar_pay,WelvezoNaqlListPrice,RoomSar,room_sar")
-        add(SilaNumberKind.Cost, "ItemCost,CurrCost,UnitCost,NewUnitCost,OldUnitCost,PreviousItemCost,CostBeforeExpenses,CostBeforeExpenses6,CostAfterExpenses6,KmiaCost,CurrCost_da,CurrCost_ma")
-        add(SilaNumberKind.Rate, "CurrSarf,CurrSarf_da,CurrSarf_ma,AvgCurrSarf,SarSarf")
-        add(SilaNumberKind.Percent, "DiscountPercent,WelvezoNisba,CostAllocationPercent,OverheadPercent,KmiaNisba,ItemKmiaNisba,MontajItemNisba,CurrAlkhasmNisba,AlkhasmNisba")
-        add(SilaNumberKind.Amount, "Sum,Alkhasm,Alsafy,Almadfo,Albaqy,Alqema,Alrebah,FatoraTotal,FatoraAlkhasm,FatoraAlsafy,FatoraAlmadfo,FatoraAlmadfoCard,FatoraAlbaqy,FatoraRebah,FatoraTotalCost,FatoraTotalMasrof,CurrFatoraTotal,CurrFatoraAlkhasm,CurrFatoraAlsafy,CurrFatoraAlmadfo,CurrFatoraAlmadfoCard,CurrFatoraAlbaqy,CurrFatoraTotalCost,ma,da,Currma,Currda,ma1,da1,ma2,da2,sum_ma,sum_da,SumMa,SumDa,CurrMelsavel,TreeMelsavel,TreeCurrMelsavel,TreeMelsavelBefor,TreeMelsavelAfter,MelsavelFirstMa,MelsavelFirstDa,OpeningBalance,BookBalance,Amount,AmountBase,AmountCurrency,BaseAmount,TotalCost,InventoryCostTotal,EsalAlQema,EsalAlkhasm,EsalAlQema_da,EsalAlQema_ma,CurrEsalAlQema,CurrEsalAlkhasm,CurrEsalAlQema_da,CurrEsalAlQema_ma,WelvezoTotal,WelvezoSafy,WelvezoHomola,WelvezoNaqlQema,ItemAlKhasm,ItemAledafat,MandobQema,SumAlmadfo,TotalAlmadfo,total,total_almadfo,ExpenseAllocated,ExpenseAllocated3,ManualExpenseAllocation,AltahmelQema,AljardQema,DocAlqema,doc_alqema,DocSum,ItemCostSum,SumCurrCost,SumCurrCost_da,SumCurrCost_ma,AllocatedDiscountBase,AmalQema,BaladyQema,NaqabaQema,DriverQema,EntajCostQema,GarmetraAmalCost,GarmetraAmalCostQema,ContractValue,ClosingAmount,OpeningAmount,CurrentAmount,RemainingAmount,DifferenceAmount,ActualAmount,DefaultAmount,ProceedsAmount,DepAmount,CostAmount,ActualCost,PlannedCost,EstimatedCost,JardCost,NewCostTotal,OldCostTotal,DirectMaterialCost,SharedMaterialCost,CapitalizedCost,CorrectedAmount,OldAmount,ExpectedCash,ActualCash,OpeningCash,OpeningBank,HospitalCashAmount,HospitalCardAmount,RoomTotalSar,room_total_sar,TotalBase,TotalCurrency,TotalZyadaValue,TotalAjezValue,AjezAmount,FaiedAmount,SettlementDelivered,SettlementReceived,ShiftDifference,CustomerMaxMelsavel,MaxMelsavel,max_melsavel,OperatingDebit,OperatingCredit,CurrCredit,ComparativeAmount,UserKhazenaQema,TxtUserKhazenaQema,MasrofQema,Masrof,ItemMasrof,Total,NetTotal,GrossTotal,DiscountTotal,Paid,Remaining,Balance")
+        add(VelratoNumberKind.Quantity, "Kmia,KmiaShra,KmiaPay,FatoraKmia,UnitKmia,ItemKmia,ItemKmiaGift,MaxUnitKmia,DisplayMaxUnitKmia,EnterKmia,BookKmia,KmiaJard,MontajKmia,PhysicalKmia,WelvezoHajezKmia,SerialKmiaShra,SerialKmiaPay,Quantity,SalesQuantity,PresQuantity,ItemMelsavel,StoreMelsavel,SlahiaMelsavel,UnitMelsavel,Melsavel,ItemMelsavelLow,FatoraKmia_Mardod,OriginalBookKmia,RolledPhysicalKmia,LedgerKmiaAtCount,JardRawCountKmia,JardBookKmiaAtCount,MovementAfterCount,JardMovementAfterCount,ManualSalesQuantity,ActualBaseQuantity,PlannedBaseQuantity,RecipeRawQuantity,RecipeOutputBaseQuantity,WageQuantity,ManualWageQuantity,PieceCount,QtyPerDay,SumKmia,TotalKmia,MelsavelKmia,KmiaBefore,KmiaAfter,Aladad,Altol,Alard,Alertefa,ItemAladad,ItemAltol,ItemAlard,ItemAlertefa,TotalPCs,FatoraPCs,ItemCount,KmiaTotal,TotalQuantity,Weight,Area,Volume")
+        add(VelratoNumberKind.Price, "Sar,CurrSar,ItemSar,ItemSarJ,ItemSarJJ,ItemSarPay,ItemSarPayJ,UnitSar,DocSar,SellingPrice,Sar_Mardod,EstimatedUnitPrice,itm_sar_pay,WelvezoNaqlListPrice,RoomSar,room_sar")
+        add(VelratoNumberKind.Cost, "ItemCost,CurrCost,UnitCost,NewUnitCost,OldUnitCost,PreviousItemCost,CostBeforeExpenses,CostBeforeExpenses6,CostAfterExpenses6,KmiaCost,CurrCost_da,CurrCost_ma")
+        add(VelratoNumberKind.Rate, "CurrSarf,CurrSarf_da,CurrSarf_ma,AvgCurrSarf,SarSarf")
+        add(VelratoNumberKind.Percent, "DiscountPercent,WelvezoNisba,CostAllocationPercent,OverheadPercent,KmiaNisba,ItemKmiaNisba,MontajItemNisba,CurrAlkhasmNisba,AlkhasmNisba")
+        add(VelratoNumberKind.Amount, "Sum,Alkhasm,Alsafy,Almadfo,Albaqy,Alqema,Alrebah,FatoraTotal,FatoraAlkhasm,FatoraAlsafy,FatoraAlmadfo,FatoraAlmadfoCard,FatoraAlbaqy,FatoraRebah,FatoraTotalCost,FatoraTotalMasrof,CurrFatoraTotal,CurrFatoraAlkhasm,CurrFatoraAlsafy,CurrFatoraAlmadfo,CurrFatoraAlmadfoCard,CurrFatoraAlbaqy,CurrFatoraTotalCost,ma,da,Currma,Currda,ma1,da1,ma2,da2,sum_ma,sum_da,SumMa,SumDa,CurrMelsavel,TreeMelsavel,TreeCurrMelsavel,TreeMelsavelBefor,TreeMelsavelAfter,MelsavelFirstMa,MelsavelFirstDa,OpeningBalance,BookBalance,Amount,AmountBase,AmountCurrency,BaseAmount,TotalCost,InventoryCostTotal,EsalAlQema,EsalAlkhasm,EsalAlQema_da,EsalAlQema_ma,CurrEsalAlQema,CurrEsalAlkhasm,CurrEsalAlQema_da,CurrEsalAlQema_ma,WelvezoTotal,WelvezoSafy,WelvezoHomola,WelvezoNaqlQema,ItemAlKhasm,ItemAledafat,MandobQema,SumAlmadfo,TotalAlmadfo,total,total_almadfo,ExpenseAllocated,ExpenseAllocated3,ManualExpenseAllocation,AltahmelQema,AljardQema,DocAlqema,doc_alqema,DocSum,ItemCostSum,SumCurrCost,SumCurrCost_da,SumCurrCost_ma,AllocatedDiscountBase,AmalQema,BaladyQema,NaqabaQema,DriverQema,EntajCostQema,GarmetraAmalCost,GarmetraAmalCostQema,ContractValue,ClosingAmount,OpeningAmount,CurrentAmount,RemainingAmount,DifferenceAmount,ActualAmount,DefaultAmount,ProceedsAmount,DepAmount,CostAmount,ActualCost,PlannedCost,EstimatedCost,JardCost,NewCostTotal,OldCostTotal,DirectMaterialCost,SharedMaterialCost,CapitalizedCost,CorrectedAmount,OldAmount,ExpectedCash,ActualCash,OpeningCash,OpeningBank,HospitalCashAmount,HospitalCardAmount,RoomTotalSar,room_total_sar,TotalBase,TotalCurrency,TotalZyadaValue,TotalAjezValue,AjezAmount,FaiedAmount,SettlementDelivered,SettlementReceived,ShiftDifference,CustomerMaxMelsavel,MaxMelsavel,max_melsavel,OperatingDebit,OperatingCredit,CurrCredit,ComparativeAmount,UserKhazenaQema,TxtUserKhazenaQema,MasrofQema,Masrof,ItemMasrof,Total,NetTotal,GrossTotal,DiscountTotal,Paid,Remaining,Balance")
         Return result
     End Function
 
@@ -244,14 +244,14 @@ Public NotInheritable Class SilaNumberGlobalHooks
 
     Private NotInheritable Class EditorAttachment
         Private ReadOnly _editor As Global.DevExpress.XtraEditors.TextEdit
-        Private ReadOnly _kind As SilaNumberKind
+        Private ReadOnly _kind As VelratoNumberKind
         Private _snapshot As VelratoNumberFormat.Snapshot
 
         ''' <summary>
         ''' SettingsSaved is a Shared event, so this subscription keeps the attachment alive until
         ''' the editor is disposed and EditorDisposed removes all three handlers.
         ''' </summary>
-        Public Sub New(editor As Global.DevExpress.XtraEditors.TextEdit, kind As SilaNumberKind, snapshot As VelratoNumberFormat.Snapshot)
+        Public Sub New(editor As Global.DevExpress.XtraEditors.TextEdit, kind As VelratoNumberKind, snapshot As VelratoNumberFormat.Snapshot)
             _editor = editor
             _kind = kind
             _snapshot = snapshot
@@ -317,7 +317,7 @@ Public NotInheritable Class SilaNumberGlobalHooks
     End Class
 
     Private Shared Sub AttachEditor(owner As Form, editor As Global.DevExpress.XtraEditors.TextEdit, snapshot As VelratoNumberFormat.Snapshot)
-        Dim kind As SilaNumberKind
+        Dim kind As VelratoNumberKind
         ' Editors are matched to a kind by control Name through Fields. Unnamed or unlisted
         ' editors are left alone.
         If Not Fields.TryGetValue(editor.Name, kind) Then Return

@@ -113,9 +113,9 @@ Partial Public NotInheritable Class SilaWebPrints
         debit = master.Rows.Cast(Of DataRow)().Sum(Function(line) Num(line, "ma"))
         credit = master.Rows.Cast(Of DataRow)().Sum(Function(line) Num(line, "da"))
         amountLine = "إجمـالي المدين : " &
-        debit.ToString(format.ResolveFormat(SilaNumberKind.Amount, "n3"), CultureInfo.CurrentCulture) &
+        debit.ToString(format.ResolveFormat(VelratoNumberKind.Amount, "n3"), CultureInfo.CurrentCulture) &
         "      إجمـالي الدائـن : " &
-        credit.ToString(format.ResolveFormat(SilaNumberKind.Amount, "n3"), CultureInfo.CurrentCulture)
+        credit.ToString(format.ResolveFormat(VelratoNumberKind.Amount, "n3"), CultureInfo.CurrentCulture)
         head_line = "تسلسل " & Txt(head, "SheetName") & " [ رقم : " & Txt(head, "DocumentNo") & " ] - [ قيد رقم : " & Txt(head, "QaidID") & " ] - [ تاريخ القيد : " & CDate(head("DocumentDate")).ToString("yyyy-MM-dd") & " ] | " & Txt(head, "Note")
         ' Any line whose currency name differs from the system currency adds a second title line
         ' marking the entry as multi-currency.
@@ -256,22 +256,22 @@ Partial Public NotInheritable Class SilaWebPrints
                         column.DisplayFormat.FormatString = "yyyy-MM-dd"
                     End If
                     column.AppearanceCell.TextOptions.HAlignment = HorzAlignment.Center
-                    Dim numberKind As SilaNumberKind? = Nothing
+                    Dim numberKind As VelratoNumberKind? = Nothing
                     Select Case column.FieldName
                         Case "Currma", "Currda", "ma", "da", "AljardQema"
-                            numberKind = SilaNumberKind.Amount
+                            numberKind = VelratoNumberKind.Amount
                         Case "CurrSarf"
-                            numberKind = SilaNumberKind.Rate
+                            numberKind = VelratoNumberKind.Rate
                         Case "ItemCost"
-                            numberKind = SilaNumberKind.Cost
+                            numberKind = VelratoNumberKind.Cost
                         Case "PhysicalKmia", "KmiaJard", "BookKmia", "Ajez", "Zyada"
-                            numberKind = SilaNumberKind.Quantity
+                            numberKind = VelratoNumberKind.Quantity
                     End Select
                     If numberKind.HasValue Then
                         column.DisplayFormat.FormatType = DevExpress.Utils.FormatType.Numeric
                         ' Rates are passed "n4" and all other kinds "n3" as the second argument of
                         ' ResolveFormat.
-                        column.DisplayFormat.FormatString = formats.ResolveFormat(numberKind.Value, If(numberKind.Value = SilaNumberKind.Rate, "n4", "n3"))
+                        column.DisplayFormat.FormatString = formats.ResolveFormat(numberKind.Value, If(numberKind.Value = VelratoNumberKind.Rate, "n4", "n3"))
                     End If
                 Next
                 ' Creating the control and refreshing after column setup lets the printed layout

@@ -393,7 +393,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' documents. Legacy role columns come next, then the legacy user row. A missing or NULL
         ' value means own documents only.
         If snapshot IsNot Nothing AndAlso snapshot.RoleSavedByScreen AndAlso
-           snapshot.Scopes.TryGetValue(resourceKey, scope) Then Return scope >= SilaPermissionDataScope.Group
+           snapshot.Scopes.TryGetValue(resourceKey, scope) Then Return scope >= SilaPermissionDataScope.Assigned
         If snapshot IsNot Nothing AndAlso snapshot.SchemaReady AndAlso snapshot.RoleConfigured AndAlso _
            snapshot.LegacyRoleColumns.Contains("ShowAllDocument") Then _
             Return snapshot.LegacyRoleAllowedFields.Contains("ShowAllDocument")

@@ -16,7 +16,7 @@ Friend NotInheritable Class SilaWhatsAppCenterDeviceState
 
     Public Property IsEnabled As Boolean
 
-    Public Property Mode As SilaWhatsAppDeviceMode
+    Public Property Mode As VelratoWhatsAppDeviceMode
 
     Public Property DispatcherFingerprint As String
 

@@ -259,14 +259,14 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
     End Function
 
     Public Shared Function RouteText(
-        mode As SilaWhatsAppDeviceMode,
+        mode As VelratoWhatsAppDeviceMode,
         dispatcherFingerprint As String) As String
         Select Case mode
-            Case SilaWhatsAppDeviceMode.Independent
+            Case VelratoWhatsAppDeviceMode.Independent
                 Return "هذا الجهاز يرسل مباشرة"
-            Case SilaWhatsAppDeviceMode.SharedQueueDispatcher
+            Case VelratoWhatsAppDeviceMode.SharedQueueDispatcher
                 Return "هذا الجهاز موزع للطابور المشترك"
-            Case SilaWhatsAppDeviceMode.SharedQueueMember
+            Case VelratoWhatsAppDeviceMode.SharedQueueMember
                 ' A member shows its dispatcher fingerprint, or a not-specified text when it is
                 ' blank.
                 Dim fingerprint = If(dispatcherFingerprint, String.Empty).Trim()
@@ -923,16 +923,16 @@ Public NotInheritable Class SilaWhatsAppCenterPresenter
         Return New VelratoWhatsAppAutomationRuleDraft() With {.IsEnabled = False}
     End Function
 
-    Public Shared Function JobStatusText(status As SilaWhatsAppJobStatus) As String
+    Public Shared Function JobStatusText(status As VelratoWhatsAppJobStatus) As String
         Select Case status
-            Case SilaWhatsAppJobStatus.Pending : Return "قيد الانتظار"
-            Case SilaWhatsAppJobStatus.Claimed : Return "محجوزة للمعالجة"
-            Case SilaWhatsAppJobStatus.Uploading : Return "جاري رفع المرفق"
-            Case SilaWhatsAppJobStatus.Sending : Return "جاري الإرسال"
-            Case SilaWhatsAppJobStatus.Accepted : Return "مقبولة للإرسال"
-            Case SilaWhatsAppJobStatus.Failed : Return "فشلت"
-            Case SilaWhatsAppJobStatus.UnknownOutcome : Return "تحتاج مراجعة"
-            Case SilaWhatsAppJobStatus.Cancelled : Return "ملغاة"
+            Case VelratoWhatsAppJobStatus.Pending : Return "قيد الانتظار"
+            Case VelratoWhatsAppJobStatus.Claimed : Return "محجوزة للمعالجة"
+            Case VelratoWhatsAppJobStatus.Uploading : Return "جاري رفع المرفق"
+            Case VelratoWhatsAppJobStatus.Sending : Return "جاري الإرسال"
+            Case VelratoWhatsAppJobStatus.Accepted : Return "مقبولة للإرسال"
+            Case VelratoWhatsAppJobStatus.Failed : Return "فشلت"
+            Case VelratoWhatsAppJobStatus.UnknownOutcome : Return "تحتاج مراجعة"
+            Case VelratoWhatsAppJobStatus.Cancelled : Return "ملغاة"
             Case Else : Return "غير معروفة"
         End Select
     End Function

@@ -410,7 +410,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
         Return _centerRepository.ReadDispatchers(_deviceFingerprint)
     End Function
 
-    Public Sub SaveDevice(mode As SilaWhatsAppDeviceMode, dispatcher As String)
+    Public Sub SaveDevice(mode As VelratoWhatsAppDeviceMode, dispatcher As String)
         ' Blocks the calling thread until the administration lease is granted, so a device
         ' save never runs alongside a session create or delete.
         Using lease = _administrationCoordinator.AcquireAsync(CancellationToken.None).GetAwaiter().GetResult()
@@ -487,8 +487,8 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
         Dim state = _centerRepository.ReadDevice(_deviceFingerprint)
         If state Is Nothing OrElse Not state.Exists Then Throw New InvalidOperationException("WA_DEVICE_STATE_MISSING")
         If Not state.IsEnabled Then Throw New InvalidOperationException("WA_DEVICE_DISABLED")
-        If state.Mode <> SilaWhatsAppDeviceMode.SingleDeviceDispatcher AndAlso
-           state.Mode <> SilaWhatsAppDeviceMode.SharedQueueDispatcher Then
+        If state.Mode <> VelratoWhatsAppDeviceMode.Independent AndAlso
+           state.Mode <> VelratoWhatsAppDeviceMode.SharedQueueDispatcher Then
             Throw New InvalidOperationException("WA_DEVICE_NOT_DISPATCHER")
         End If
         If Not String.IsNullOrWhiteSpace(state.SessionId) Then
@@ -766,8 +766,8 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
         Dim state = _centerRepository.ReadDevice(_deviceFingerprint)
         If state Is Nothing OrElse Not state.Exists Then Throw New InvalidOperationException("WA_DEVICE_STATE_MISSING")
         If Not state.IsEnabled Then Throw New InvalidOperationException("WA_DEVICE_DISABLED")
-        If state.Mode <> SilaWhatsAppDeviceMode.SingleDeviceDispatcher AndAlso
-           state.Mode <> SilaWhatsAppDeviceMode.SharedQueueDispatcher Then
+        If state.Mode <> VelratoWhatsAppDeviceMode.Independent AndAlso
+           state.Mode <> VelratoWhatsAppDeviceMode.SharedQueueDispatcher Then
             Throw New InvalidOperationException("WA_DEVICE_NOT_DISPATCHER")
         End If
         If String.IsNullOrWhiteSpace(state.SessionId) Then Throw New InvalidOperationException("WA_SESSION_NOT_CONFIGURED")

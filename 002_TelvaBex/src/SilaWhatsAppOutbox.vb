@@ -52,7 +52,7 @@ End Class
 
 Public NotInheritable Class SilaWhatsAppDeviceConfiguration
     Public Property DeviceFingerprint As String
-    Public Property Mode As SilaWhatsAppDeviceMode
+    Public Property Mode As VelratoWhatsAppDeviceMode
     Public Property DispatcherFingerprint As String
     Public Property SessionId As String
     Public Property Enabled As Boolean
@@ -67,7 +67,7 @@ Public NotInheritable Class SilaWhatsAppOutboxJob
     Public Property MessageKind As String
     Public Property AssignedDispatcherFingerprint As String
     Public Property SessionId As String
-    Public Property Status As SilaWhatsAppJobStatus
+    Public Property Status As VelratoWhatsAppJobStatus
     Public Property LeaseToken As String
     Public Property NextAttemptAtUtc As Date
     Public Property AttemptCount As Integer

@@ -148,10 +148,10 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
                     ' A shared-queue member hands its jobs to its configured dispatcher. Any other
                     ' mode dispatches its own jobs. The dispatcher's current session id is stamped
                     ' on the row, and ClaimOne only serves rows for that session.
-                    Dim dispatcherFingerprint = If(creator.Mode = SilaWhatsAppDeviceMode.SharedQueueMember,
+                    Dim dispatcherFingerprint = If(creator.Mode = VelratoWhatsAppDeviceMode.SharedQueueMember,
                         creator.DispatcherFingerprint, creator.DeviceFingerprint)
                     If String.IsNullOrWhiteSpace(dispatcherFingerprint) Then Throw New InvalidOperationException("SILA_WHATSAPP_DISPATCHER_NOT_CONFIGURED")
-                    Dim dispatcher = If(creator.Mode = SilaWhatsAppDeviceMode.SharedQueueMember,
+                    Dim dispatcher = If(creator.Mode = VelratoWhatsAppDeviceMode.SharedQueueMember,
                         GetDeviceWithin(connection, transaction, dispatcherFingerprint), creator)
                     If dispatcher Is Nothing OrElse String.IsNullOrWhiteSpace(dispatcher.SessionId) Then Throw New InvalidOperationException("SILA_WHATSAPP_DISPATCHER_SESSION_NOT_CONFIGURED")
                     Dim outboxId As Long
@@ -342,7 +342,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
         ' Serializable request locking prevents a concurrent duplicate insert;
         ' this read proves the stored payload is semantically identical.
         Dim outboxId As Long
-        Dim status As SilaWhatsAppJobStatus
+        Dim status As VelratoWhatsAppJobStatus
         Using command As New SqlCommand(
             "SELECT OutboxId,BatchId,RecipientE164,MessageText,MessageKind," &
             "SourceKind,SourceId,CreatedDeviceFingerprint,CreatedByUser,JobStatus " &
@@ -352,7 +352,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
                 ' A missing row or a second row with this request id is a conflict.
                 If Not reader.Read() Then Throw New InvalidOperationException(RequestConflictDiagnostic)
                 outboxId = reader.GetInt64(0)
-                status = CType(reader.GetInt32(9), SilaWhatsAppJobStatus)
+                status = CType(reader.GetInt32(9), VelratoWhatsAppJobStatus)
                 ' Comparisons are ordinal and follow the defaults used at insert: empty text,
                 ' "Text" kind, and the trimmed fingerprint.
                 If outboxId <> existing.OutboxId OrElse
@@ -375,7 +375,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
     Private Shared Sub VerifyExistingAttachment(connection As SqlConnection,
                                                 transaction As SqlTransaction,
                                                 outboxId As Long,
-                                                status As SilaWhatsAppJobStatus,
+                                                status As VelratoWhatsAppJobStatus,
                                                 requested As SilaWhatsAppOutboxAttachment)
         Using command As New SqlCommand(
             "SELECT a.AttachmentKind,a.SafeFileName,a.MimeType,a.SizeBytes,a.Sha256," &
@@ -476,12 +476,12 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
                         ' Without a blob, missing own bytes are explained by an accepted job whose
                         ' purge is stamped, or by a failed, unknown or cancelled job purged at or
                         ' after its retention deadline.
-                        Dim nonBlobanAcknowledged = status = SilaWhatsAppJobStatus.Accepted AndAlso
+                        Dim nonBlobanAcknowledged = status = VelratoWhatsAppJobStatus.Accepted AndAlso
                             blobPurgedAtUtc.HasValue
                         Dim nonBlobanExpired =
-                            (status = SilaWhatsAppJobStatus.Failed OrElse
-                             status = SilaWhatsAppJobStatus.UnknownOutcome OrElse
-                             status = SilaWhatsAppJobStatus.Cancelled) AndAlso
+                            (status = VelratoWhatsAppJobStatus.Failed OrElse
+                             status = VelratoWhatsAppJobStatus.UnknownOutcome OrElse
+                             status = VelratoWhatsAppJobStatus.Cancelled) AndAlso
                             blobPurgedAtUtc.HasValue AndAlso blobRetainUntilUtc.HasValue AndAlso
                             blobPurgedAtUtc.Value >= blobRetainUntilUtc.Value
                         If Not nonBlobanAcknowledged AndAlso Not nonBlobanExpired Then _
@@ -672,7 +672,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
         End Using
     End Function
 
-    Public Function RenewJobLease(outboxId As Long, expectedStatus As SilaWhatsAppJobStatus,
+    Public Function RenewJobLease(outboxId As Long, expectedStatus As VelratoWhatsAppJobStatus,
                                   leaseToken As String, expiresUtc As Date) As Boolean _
         Implements ISilaWhatsAppQueueStore.RenewJobLease
         Dim parsedToken As Guid
@@ -763,7 +763,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
                     End If
                     ' The event records the attempt count after the claim increments it. A first
                     ' claim logs attempt 1.
-                    AppendEvent(connection, transaction, claimed.OutboxId, SilaWhatsAppJobStatus.Pending, SilaWhatsAppJobStatus.Claimed, claimed.AttemptCount, Nothing, Nothing, dispatcherFingerprint, Nothing)
+                    AppendEvent(connection, transaction, claimed.OutboxId, VelratoWhatsAppJobStatus.Pending, VelratoWhatsAppJobStatus.Claimed, claimed.AttemptCount, Nothing, Nothing, dispatcherFingerprint, Nothing)
                     transaction.Commit()
                     Return claimed
                 Catch
@@ -775,8 +775,8 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
     End Function
 
     ''' <summary>Records the transition only when job status, lease token, and authoritative lifetime agree.</summary>
-    Public Function Transition(outboxId As Long, expectedStatus As SilaWhatsAppJobStatus,
-                               leaseToken As String, nextStatus As SilaWhatsAppJobStatus,
+    Public Function Transition(outboxId As Long, expectedStatus As VelratoWhatsAppJobStatus,
+                               leaseToken As String, nextStatus As VelratoWhatsAppJobStatus,
                                nowUtc As DateTime, diagnosticCode As String,
                                retryAtUtc As DateTime?, providerMessageId As String,
                                Optional providerStatus As String = Nothing,
@@ -827,7 +827,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
                 Dim effectiveDiagnosticCode = diagnosticCode
                 Dim effectiveRetryAtUtc = retryAtUtc
                 Dim rateLimitedClaim =
-                    nextStatus = SilaWhatsAppJobStatus.Pending AndAlso
+                    nextStatus = VelratoWhatsAppJobStatus.Pending AndAlso
                     String.Equals(diagnosticCode, "WA_RATE_LIMITED",
                                   StringComparison.Ordinal)
                 ' A send that was already in flight when cancellation arrived on the job or its
@@ -835,13 +835,13 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
                 ' rate-limited results are therefore rewritten to UnknownOutcome with no retry
                 ' time.
                 Dim cancellationInvalidatesSend =
-                    expectedStatus = SilaWhatsAppJobStatus.Sending AndAlso
+                    expectedStatus = VelratoWhatsAppJobStatus.Sending AndAlso
                     batchCancellationRequested AndAlso
-                    (nextStatus = SilaWhatsAppJobStatus.Accepted OrElse
-                     nextStatus = SilaWhatsAppJobStatus.Failed OrElse
+                    (nextStatus = VelratoWhatsAppJobStatus.Accepted OrElse
+                     nextStatus = VelratoWhatsAppJobStatus.Failed OrElse
                      rateLimitedClaim)
                 If cancellationInvalidatesSend Then
-                    effectiveNextStatus = SilaWhatsAppJobStatus.UnknownOutcome
+                    effectiveNextStatus = VelratoWhatsAppJobStatus.UnknownOutcome
                     effectiveDiagnosticCode = "WA_SEND_CANCELLED_AFTER_DISPATCH_UNKNOWN"
                     effectiveRetryAtUtc = Nothing
                 End If
@@ -875,7 +875,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
                         AppendEvent(connection, transaction, outboxId, expectedStatus,
                                     effectiveNextStatus,
                                     currentAttempt, effectiveDiagnosticCode, providerMessageId, eventDevice, eventUser)
-                    If updated AndAlso effectiveNextStatus = SilaWhatsAppJobStatus.Accepted Then
+                    If updated AndAlso effectiveNextStatus = VelratoWhatsAppJobStatus.Accepted Then
                         ' On acceptance the job's own attachment bytes are dropped in the same
                         ' transaction, with PurgedAtUtc marking when.
                         Using purge As New SqlCommand(
@@ -897,9 +897,9 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
                         End Using
                     End If
                     If updated Then
-                        If effectiveNextStatus = SilaWhatsAppJobStatus.Failed OrElse
-                           effectiveNextStatus = SilaWhatsAppJobStatus.UnknownOutcome OrElse
-                           effectiveNextStatus = SilaWhatsAppJobStatus.Cancelled Then
+                        If effectiveNextStatus = VelratoWhatsAppJobStatus.Failed OrElse
+                           effectiveNextStatus = VelratoWhatsAppJobStatus.UnknownOutcome OrElse
+                           effectiveNextStatus = VelratoWhatsAppJobStatus.Cancelled Then
                             ' Retention is raised to at least seven days after nowUtc and never
                             ' shortened. A row already kept ten days out keeps its date, and one
                             ' due in two days moves to seven.
@@ -1051,15 +1051,15 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
     End Function
 
     ''' <summary>Returns a claimed job to the queue for session recovery without consuming an attempt.</summary>
-    Public Function ReturnClaimForSessionRecovery(outboxId As Long, expectedStatus As SilaWhatsAppJobStatus, leaseToken As String,
+    Public Function ReturnClaimForSessionRecovery(outboxId As Long, expectedStatus As VelratoWhatsAppJobStatus, leaseToken As String,
                                                   nowUtc As DateTime,
                                                   Optional diagnosticCode As String = "WA_SESSION_KEY_RECOVERY_REQUIRED",
                                                   Optional userMessage As String = "يلزم إكمال استعادة مفتاح جلسة واتساب قبل الإرسال.") _
         As Boolean Implements ISilaWhatsAppQueueStore.ReturnClaimForSessionRecovery
         ' Only Claimed and Uploading jobs can be returned. Once sending has begun, the outcome
         ' goes through Transition.
-        If expectedStatus <> SilaWhatsAppJobStatus.Claimed AndAlso
-           expectedStatus <> SilaWhatsAppJobStatus.Uploading Then Return False
+        If expectedStatus <> VelratoWhatsAppJobStatus.Claimed AndAlso
+           expectedStatus <> VelratoWhatsAppJobStatus.Uploading Then Return False
         Dim parsedToken As Guid
         If Not Guid.TryParse(leaseToken, parsedToken) Then Return False
         Dim safeDiagnostic As String = If(String.IsNullOrWhiteSpace(diagnosticCode),
@@ -1133,7 +1133,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
                         Dim returned = Convert.ToInt32(update.ExecuteScalar(), Globalization.CultureInfo.InvariantCulture) = 1
                         If returned Then _
                             AppendEvent(connection, transaction, outboxId, expectedStatus,
-                                        SilaWhatsAppJobStatus.Pending, attempt, safeDiagnostic, Nothing,
+                                        VelratoWhatsAppJobStatus.Pending, attempt, safeDiagnostic, Nothing,
                                         device, user)
                         transaction.Commit()
                         Return returned
@@ -1517,8 +1517,8 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
     End Sub
 
     Friend Shared Sub AppendEvent(connection As SqlConnection, transaction As SqlTransaction,
-                                  outboxId As Long, previousStatus As SilaWhatsAppJobStatus?,
-                                  nextStatus As SilaWhatsAppJobStatus, attemptNo As Integer,
+                                  outboxId As Long, previousStatus As VelratoWhatsAppJobStatus?,
+                                  nextStatus As VelratoWhatsAppJobStatus, attemptNo As Integer,
                                   diagnosticCode As String, providerMessageId As String, deviceFingerprint As String,
                                   userId As Long?)
         ' Events must join the caller's transaction, so they commit or roll back with the status
@@ -1549,37 +1549,37 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
     End Function
 
     ''' <summary>Allows only the production lifecycle and its deliberate any-time lifetime cancellations.</summary>
-    Private Shared Function IsLegalTransition(expectedStatus As SilaWhatsAppJobStatus, nextStatus As SilaWhatsAppJobStatus, diagnosticCode As String) As Boolean
+    Private Shared Function IsLegalTransition(expectedStatus As VelratoWhatsAppJobStatus, nextStatus As VelratoWhatsAppJobStatus, diagnosticCode As String) As Boolean
         ' Claimed may skip Uploading and go straight to Sending.
-        If expectedStatus = SilaWhatsAppJobStatus.Claimed Then
-            Return nextStatus = SilaWhatsAppJobStatus.Uploading OrElse
-                   nextStatus = SilaWhatsAppJobStatus.Sending OrElse
-                   nextStatus = SilaWhatsAppJobStatus.Pending OrElse
-                   nextStatus = SilaWhatsAppJobStatus.Failed OrElse
-                   nextStatus = SilaWhatsAppJobStatus.Cancelled
+        If expectedStatus = VelratoWhatsAppJobStatus.Claimed Then
+            Return nextStatus = VelratoWhatsAppJobStatus.Uploading OrElse
+                   nextStatus = VelratoWhatsAppJobStatus.Sending OrElse
+                   nextStatus = VelratoWhatsAppJobStatus.Pending OrElse
+                   nextStatus = VelratoWhatsAppJobStatus.Failed OrElse
+                   nextStatus = VelratoWhatsAppJobStatus.Cancelled
         End If
-        If expectedStatus = SilaWhatsAppJobStatus.Uploading Then
-            Return nextStatus = SilaWhatsAppJobStatus.Sending OrElse
-                   nextStatus = SilaWhatsAppJobStatus.Pending OrElse
-                   nextStatus = SilaWhatsAppJobStatus.Failed OrElse
-                   nextStatus = SilaWhatsAppJobStatus.Cancelled
+        If expectedStatus = VelratoWhatsAppJobStatus.Uploading Then
+            Return nextStatus = VelratoWhatsAppJobStatus.Sending OrElse
+                   nextStatus = VelratoWhatsAppJobStatus.Pending OrElse
+                   nextStatus = VelratoWhatsAppJobStatus.Failed OrElse
+                   nextStatus = VelratoWhatsAppJobStatus.Cancelled
         End If
         ' Sending can end as Accepted, Failed or UnknownOutcome, or go back to Pending only with
         ' WA_RATE_LIMITED. It is never cancelled directly, and Pending is entered by ClaimOne
         ' alone.
-        Return expectedStatus = SilaWhatsAppJobStatus.Sending AndAlso
-               (nextStatus = SilaWhatsAppJobStatus.Accepted OrElse
-                nextStatus = SilaWhatsAppJobStatus.Failed OrElse
-                nextStatus = SilaWhatsAppJobStatus.UnknownOutcome OrElse
-                (nextStatus = SilaWhatsAppJobStatus.Pending AndAlso
+        Return expectedStatus = VelratoWhatsAppJobStatus.Sending AndAlso
+               (nextStatus = VelratoWhatsAppJobStatus.Accepted OrElse
+                nextStatus = VelratoWhatsAppJobStatus.Failed OrElse
+                nextStatus = VelratoWhatsAppJobStatus.UnknownOutcome OrElse
+                (nextStatus = VelratoWhatsAppJobStatus.Pending AndAlso
                  String.Equals(diagnosticCode, "WA_RATE_LIMITED", StringComparison.Ordinal)))
     End Function
 
-    Private Shared Function IsTerminal(status As SilaWhatsAppJobStatus) As Boolean
-        Return status = SilaWhatsAppJobStatus.Accepted OrElse
-               status = SilaWhatsAppJobStatus.Failed OrElse
-               status = SilaWhatsAppJobStatus.UnknownOutcome OrElse
-               status = SilaWhatsAppJobStatus.Cancelled
+    Private Shared Function IsTerminal(status As VelratoWhatsAppJobStatus) As Boolean
+        Return status = VelratoWhatsAppJobStatus.Accepted OrElse
+               status = VelratoWhatsAppJobStatus.Failed OrElse
+               status = VelratoWhatsAppJobStatus.UnknownOutcome OrElse
+               status = VelratoWhatsAppJobStatus.Cancelled
     End Function
 
     Private Shared Function GetDeviceWithin(connection As SqlConnection, transaction As SqlTransaction, deviceFingerprint As String) As SilaWhatsAppDeviceConfiguration
@@ -1594,7 +1594,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
                 If Not reader.Read() Then Return Nothing
                 Return New SilaWhatsAppDeviceConfiguration With {
                     .DeviceFingerprint = reader.GetString(0),
-                    .Mode = CType(reader.GetInt32(1), SilaWhatsAppDeviceMode),
+                    .Mode = CType(reader.GetInt32(1), VelratoWhatsAppDeviceMode),
                     .DispatcherFingerprint = If(reader.IsDBNull(2), Nothing, reader.GetString(2)),
                     .SessionId = If(reader.IsDBNull(3), Nothing, reader.GetString(3)),
                     .Enabled = reader.GetBoolean(4)
@@ -1644,7 +1644,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
             .MessageKind = CType(row("MessageKind"), String),
             .AssignedDispatcherFingerprint = CType(row("AssignedDispatcherFingerprint"), String),
             .SessionId = If(row.IsNull("SessionId"), CType(Nothing, String), CType(row("SessionId"), String)),
-            .Status = CType(CType(row("JobStatus"), Integer), SilaWhatsAppJobStatus),
+            .Status = CType(CType(row("JobStatus"), Integer), VelratoWhatsAppJobStatus),
             .LeaseToken = If(row.IsNull("JobLeaseToken"), CType(Nothing, String),
                 CType(row("JobLeaseToken"), Guid).ToString("D")),
             .NextAttemptAtUtc = If(row.IsNull("NextAttemptAtUtc"), Date.MinValue,
@@ -1664,7 +1664,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
             .MessageKind = reader.GetString(5),
             .AssignedDispatcherFingerprint = reader.GetString(6),
             .SessionId = If(reader.IsDBNull(7), CType(Nothing, String), reader.GetString(7)),
-            .Status = CType(reader.GetInt32(8), SilaWhatsAppJobStatus),
+            .Status = CType(reader.GetInt32(8), VelratoWhatsAppJobStatus),
             .LeaseToken = If(reader.IsDBNull(9), CType(Nothing, String),
                 reader.GetGuid(9).ToString("D")),
             .NextAttemptAtUtc = If(reader.IsDBNull(10), Date.MinValue,

@@ -27,7 +27,7 @@ End Class
 
 Public NotInheritable Class SilaWhatsAppSessionRecoveryStatus
     Public Property Pending As Boolean
-    Public Property State As SilaWhatsAppSessionRecoveryState
+    Public Property State As VelratoWhatsAppSessionRecoveryState
     Public Property DiagnosticCode As String
     Public Property UserMessageArabic As String
 

@@ -173,14 +173,14 @@ Public Interface ISilaWhatsAppQueueStore
 	''' </summary>
 	Function TryAcquireWorkerLease(ByVal deviceFingerprint As String, ByVal sessionId As String, ByVal owner As String, ByVal nowUtc As DateTime, ByVal expiresUtc As DateTime) As String
 	Function RenewWorkerLease(ByVal deviceFingerprint As String, ByVal token As String, ByVal expiresUtc As DateTime) As Boolean
-	Function RenewJobLease(ByVal outboxId As Long, ByVal expectedStatus As SilaWhatsAppJobStatus, ByVal leaseToken As String, ByVal expiresUtc As DateTime) As Boolean
+	Function RenewJobLease(ByVal outboxId As Long, ByVal expectedStatus As VelratoWhatsAppJobStatus, ByVal leaseToken As String, ByVal expiresUtc As DateTime) As Boolean
 	Function ReleaseWorkerLease(ByVal deviceFingerprint As String, ByVal token As String) As Boolean
 	''' <summary>
 	''' Needs the token returned by TryAcquireWorkerLease and yields a single job object per
 	''' call.
 	''' </summary>
 	Function ClaimOne(ByVal dispatcherFingerprint As String, ByVal sessionId As String, ByVal workerLeaseToken As String, ByVal owner As String, ByVal nowUtc As DateTime, ByVal expiresUtc As DateTime) As SilaWhatsAppOutboxJob
-	Function Transition(ByVal outboxId As Long, ByVal expectedStatus As SilaWhatsAppJobStatus, ByVal leaseToken As String, ByVal nextStatus As SilaWhatsAppJobStatus, ByVal nowUtc As DateTime, ByVal diagnosticCode As String, ByVal retryAtUtc As Date?, ByVal providerMessageId As String, Optional ByVal providerStatus As String = Nothing, Optional ByVal userMessage As String = Nothing) As Boolean
+	Function Transition(ByVal outboxId As Long, ByVal expectedStatus As VelratoWhatsAppJobStatus, ByVal leaseToken As String, ByVal nextStatus As VelratoWhatsAppJobStatus, ByVal nowUtc As DateTime, ByVal diagnosticCode As String, ByVal retryAtUtc As Date?, ByVal providerMessageId As String, Optional ByVal providerStatus As String = Nothing, Optional ByVal userMessage As String = Nothing) As Boolean
 	Function GetAttachment(ByVal outboxId As Long) As SilaWhatsAppOutboxAttachment
 	Function IsCancellationRequested(ByVal outboxId As Long) As Boolean
 	Function GetBatchExecutionPolicy(ByVal batchId As Guid?) As SilaWhatsAppBatchExecutionPolicy
@@ -197,7 +197,7 @@ Public Interface ISilaWhatsAppQueueStore
 	''' telling the user to finish restoring the WhatsApp session key before sending. This sits
 	''' beside ISilaWhatsAppSessionRecoveryGate.IsRecoveryPending.
 	''' </summary>
-	Function ReturnClaimForSessionRecovery(ByVal outboxId As Long, ByVal expectedStatus As SilaWhatsAppJobStatus, ByVal leaseToken As String, ByVal nowUtc As DateTime, Optional ByVal diagnosticCode As String = "WA_SESSION_KEY_RECOVERY_REQUIRED", Optional ByVal userMessage As String = "يلزم إكمال استعادة مفتاح جلسة واتساب قبل الإرسال.") As Boolean
+	Function ReturnClaimForSessionRecovery(ByVal outboxId As Long, ByVal expectedStatus As VelratoWhatsAppJobStatus, ByVal leaseToken As String, ByVal nowUtc As DateTime, Optional ByVal diagnosticCode As String = "WA_SESSION_KEY_RECOVERY_REQUIRED", Optional ByVal userMessage As String = "يلزم إكمال استعادة مفتاح جلسة واتساب قبل الإرسال.") As Boolean
 	Sub RecoverExpired(ByVal nowUtc As DateTime)
 End Interface
 Public Interface ISilaWhatsAppSecretProtector

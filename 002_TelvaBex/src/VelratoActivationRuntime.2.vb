@@ -1,6 +1,6 @@
 Partial Public Module VelratoActivationRuntime
 
-    Public Function ActivationStatusCaption(work As VelratoLicenseWork) As String
+    Public Function ActivationStatusCaption(work As SilaLicenseWork) As String
         SyncLock LicenseSession.Gate
             ' Work captured for a different company is stale, so no licence state is read for it.
             If Not LicenseSession.IsCurrent(work) Then
@@ -58,7 +58,7 @@ Partial Public Module VelratoActivationRuntime
         End SyncLock
     End Function
 
-    Public Sub RecordLicenseClockCheckpoint(Optional work As VelratoLicenseWork = Nothing)
+    Public Sub RecordLicenseClockCheckpoint(Optional work As SilaLicenseWork = Nothing)
         ' Managed cloud entitlement keeps no local clock checkpoints.
         If VelratoCloudRuntime.UsesManagedEntitlement Then
             Return
@@ -81,7 +81,7 @@ Partial Public Module VelratoActivationRuntime
         End SyncLock
     End Sub
 
-    Public Function SuspendCodeAndClearLocalActivation(Optional work As VelratoLicenseWork = Nothing) _
+    Public Function SuspendCodeAndClearLocalActivation(Optional work As SilaLicenseWork = Nothing) _
         As Boolean
 
         work = If(work, CaptureLicenseWork())
@@ -214,7 +214,7 @@ Partial Public Module VelratoActivationRuntime
                status = "STALE_CONTEXT"
     End Function
 
-    Private Function IsPublishedGroupedLeaseUsable(currentWork As VelratoLicenseWork) As Boolean
+    Private Function IsPublishedGroupedLeaseUsable(currentWork As SilaLicenseWork) As Boolean
         Try
             ' Architectural rule: this helper validates the last activation that
             ' was already adopted for the current license work. It must prevent

@@ -35,7 +35,7 @@ Partial Public Module VelratoActivationRuntime
         Trace.WriteLine("Cloud entitlement not ready. Transient=" & result.IsTransient.ToString() & "; Failure=" & If(denial Is Nothing, "None", denial.GetType().Name))
     End Sub
 
-    Private Sub PublishGroupedMemory(work As VelratoLicenseWork, result As VelratoGroupedStateResult)
+    Private Sub PublishGroupedMemory(work As SilaLicenseWork, result As VelratoGroupedStateResult)
         ' A transient failure leaves the published grouped lease and all in-memory activation
         ' fields untouched, and only LastRefreshResult becomes Inconclusive. Without this early
         ' return, a network drop would clear a working grouped license below.
@@ -217,7 +217,7 @@ Partial Public Module VelratoActivationRuntime
             Return False
         End Try
     End Function
-    Public Function RepairThisDevice(work As VelratoLicenseWork) As SilaLicenseRefreshResult
+    Public Function RepairThisDevice(work As SilaLicenseWork) As SilaLicenseRefreshResult
         ' A remembered identity cannot be repaired offline, so the method returns before any work
         ' or file access.
         If LicenseSession.UsingRememberedIdentity Then
@@ -268,7 +268,7 @@ Partial Public Module VelratoActivationRuntime
             Return result
         End SyncLock
     End Function
-    Private Function RepairStandaloneIdentity(work As VelratoLicenseWork) As SilaLicenseRefreshResult
+    Private Function RepairStandaloneIdentity(work As SilaLicenseWork) As SilaLicenseRefreshResult
         SyncLock LicenseSession.Gate
             ' The work's currency and legacy availability are checked again while holding the
             ' gate, because RepairStandaloneIdentity can be reached after an unlocked check.

@@ -200,7 +200,7 @@ Partial Public Module VelratoActivationRuntime
 
     End Function
 
-    Public Function SavedCodeForRepair(ByVal work As VelratoLicenseWork) As String
+    Public Function SavedCodeForRepair(ByVal work As SilaLicenseWork) As String
 
         ' Everything is read under the session gate. Work that is no longer current gets an empty
         ' string.
@@ -232,7 +232,7 @@ Partial Public Module VelratoActivationRuntime
     End Function
 
     Public Function PrepareActivationReplacement(
-        ByVal discovery As VelratoLicenseDiscovery,
+        ByVal discovery As SilaLicenseDiscovery,
         ByVal business As Guid) As SilaActivationReplacementPlan
 
         ' Replacement is refused while working from a remembered identity, and a discovery from

@@ -41,24 +41,24 @@ Partial Public Module VelratoActivationRuntime
     ''' </summary>
     <ThreadStatic> Private _legacyEntryDepth As Integer
     Private _groupedResult As VelratoGroupedStateResult
-    Private _groupedWork As VelratoLicenseWork
+    Private _groupedWork As SilaLicenseWork
 
-    Public Function CaptureLicenseWork() As VelratoLicenseWork
+    Public Function CaptureLicenseWork() As SilaLicenseWork
         Return LicenseSession.CaptureWork()
     End Function
 
     Public Function AcquireResourceLicense(
-        work As VelratoLicenseWork, kind As String, key As String) As VelratoGroupedStateResult
+        work As SilaLicenseWork, kind As String, key As String) As VelratoGroupedStateResult
 
         Return LicenseSession.AcquireResource(work, kind, key, 8)
     End Function
 
-    Public Function IsLicenseSelectionCurrent(work As VelratoLicenseWork) As Boolean
+    Public Function IsLicenseSelectionCurrent(work As SilaLicenseWork) As Boolean
         Return LicenseSession.IsSelectionCurrent(work)
     End Function
 
     Public Function EvaluateResourceLicense(
-        work As VelratoLicenseWork, kind As String, key As String) As VelratoGroupedStateResult
+        work As SilaLicenseWork, kind As String, key As String) As VelratoGroupedStateResult
 
         Return LicenseSession.EvaluateResource(work, kind, key)
     End Function
@@ -159,7 +159,7 @@ Partial Public Module VelratoActivationRuntime
         End SyncLock
     End Function
 
-    Public Function IsLicenseWorkCurrent(work As VelratoLicenseWork) As Boolean
+    Public Function IsLicenseWorkCurrent(work As SilaLicenseWork) As Boolean
         Return LicenseSession.IsCurrent(work)
     End Function
 
@@ -203,11 +203,11 @@ Partial Public Module VelratoActivationRuntime
         LicenseSession.ClearCompany()
     End Sub
 
-    Public Function DiscoverActivation(work As VelratoLicenseWork, code As String, password As String) As VelratoLicenseDiscovery
+    Public Function DiscoverActivation(work As SilaLicenseWork, code As String, password As String) As SilaLicenseDiscovery
         Return LicenseSession.Discover(work, code, password)
     End Function
 
-    Public Function IsCompanySubscriptionDeleted(discovery As VelratoLicenseDiscovery) As Boolean
+    Public Function IsCompanySubscriptionDeleted(discovery As SilaLicenseDiscovery) As Boolean
 
         ' A remembered identity is never treated as a deleted subscription, because that case
         ' needs a live company connection.
@@ -232,7 +232,7 @@ Partial Public Module VelratoActivationRuntime
             (coverage.Item2 = "Perpetual" OrElse coverage.Item2 = "Trial")
     End Function
 
-    Public Function ReleaseCompanyFromDeletedSubscription(discovery As VelratoLicenseDiscovery) As VelratoLicenseWork
+    Public Function ReleaseCompanyFromDeletedSubscription(discovery As SilaLicenseDiscovery) As SilaLicenseWork
 
         If Not IsCompanySubscriptionDeleted(discovery) Then
             Return Nothing
@@ -245,11 +245,11 @@ Partial Public Module VelratoActivationRuntime
         Return released
     End Function
 
-    Public Function ActivateGrouped(discovery As VelratoLicenseDiscovery, business As Guid) As Boolean
+    Public Function ActivateGrouped(discovery As SilaLicenseDiscovery, business As Guid) As Boolean
         Return ActivateGroupedWithStatus(discovery, business).Allowed
     End Function
 
-    Public Function ActivateGroupedWithStatus(discovery As VelratoLicenseDiscovery, business As Guid) As VelratoGroupedStateResult
+    Public Function ActivateGroupedWithStatus(discovery As SilaLicenseDiscovery, business As Guid) As VelratoGroupedStateResult
 
         ' Captured before activating, so the self-heal covers everything from the start of the
         ' attempt.
@@ -306,7 +306,7 @@ Partial Public Module VelratoActivationRuntime
         Return value.Substring(0, index) & " [" & code & "]" & value.Substring(index)
     End Function
 
-    Public Sub ActivateDiscoveredLegacy(discovery As VelratoLicenseDiscovery, operation As Action,
+    Public Sub ActivateDiscoveredLegacy(discovery As SilaLicenseDiscovery, operation As Action,
         Optional succeeded As Func(Of Boolean) = Nothing)
 
         ' Both checks run under the gate, before any legacy storage is touched. A remembered
@@ -369,7 +369,7 @@ Partial Public Module VelratoActivationRuntime
     End Function
 
     Public Function EnsureLocalLicenseInitialized(Optional forceReload As Boolean = False,
-        Optional work As VelratoLicenseWork = Nothing,
+        Optional work As SilaLicenseWork = Nothing,
         Optional checkpoint As Boolean = False) As SilaLocalLicenseInitializationResult
 
         SyncLock LicenseSession.Gate
@@ -443,7 +443,7 @@ Partial Public Module VelratoActivationRuntime
 
     Public Function TryRefreshLicenseOnline(mode As SilaLicenseRefreshMode,
         Optional serverTimeoutSeconds As Integer = 8,
-        Optional work As VelratoLicenseWork = Nothing) As SilaLicenseRefreshResult
+        Optional work As SilaLicenseWork = Nothing) As SilaLicenseRefreshResult
 
         ' Work is fixed first, so every later staleness check compares against the selection the
         ' caller started with.

@@ -469,7 +469,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
         Dim inventoryGrants() As String = {"inventory.receipt", "inventory.issue"}
         Dim resources As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Dim grants As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-        Dim scopes As New Dictionary(Of String, VelratoPermissionDataScope)(StringComparer.OrdinalIgnoreCase)
+        Dim scopes As New Dictionary(Of String, SilaPermissionDataScope)(StringComparer.OrdinalIgnoreCase)
         Dim versions As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
         For Each resourceKey In inventoryGrants
             For Each definition In VelratoPermissionCatalog.ResourceDefinitions(resourceKey)
@@ -477,11 +477,11 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
                 If current.EditorAllowedKeys.Contains(definition.PermissionKey) Then grants.Add(definition.PermissionKey)
             Next
             grants.Add(resourceKey & ".approve")
-            Dim currentScope As VelratoPermissionDataScope
+            Dim currentScope As SilaPermissionDataScope
             ' Keys the group already has on these resources are kept, and only ".approve" is
             ' added. A missing scope falls back to All when the legacy show-all flag is set,
             ' otherwise to Own. A missing version becomes 0.
-            scopes(resourceKey) = If(current.Scopes.TryGetValue(resourceKey, currentScope), currentScope, If(current.LegacyShowAllForEditor, VelratoPermissionDataScope.All, VelratoPermissionDataScope.Own))
+            scopes(resourceKey) = If(current.Scopes.TryGetValue(resourceKey, currentScope), currentScope, If(current.LegacyShowAllForEditor, SilaPermissionDataScope.All, SilaPermissionDataScope.Own))
             Dim currentVersion As Integer
             versions(resourceKey) = If(current.ProfileVersions.TryGetValue(resourceKey, currentVersion), currentVersion, 0)
         Next

@@ -263,7 +263,7 @@ Public NotInheritable Class VelratoPermissionDecision
     ''' <summary>
     ''' A new decision defaults to the Own data scope and denies both display and execution.
     ''' </summary>
-    Public Property DataScope As VelratoPermissionDataScope = VelratoPermissionDataScope.Own
+    Public Property DataScope As SilaPermissionDataScope = SilaPermissionDataScope.Own
     Public Property Reason As String = String.Empty
     Public Property Transient As Boolean
 End Class

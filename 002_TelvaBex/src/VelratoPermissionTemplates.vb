@@ -34,7 +34,7 @@ Public NotInheritable Class VelratoPermissionTemplates
     Public Shared Function Profiles() As List(Of SilaPermissionTemplateProfile)
         Dim result As New List(Of SilaPermissionTemplateProfile)
         Dim add = Function(name As String, scope As String, denied As String,
-                           dataScope As VelratoPermissionDataScope) As SilaPermissionTemplateProfile
+                           dataScope As SilaPermissionDataScope) As SilaPermissionTemplateProfile
             Dim profile As New SilaPermissionTemplateProfile(name, scope, denied, dataScope)
             result.Add(profile)
             Return profile
@@ -43,10 +43,10 @@ Public NotInheritable Class VelratoPermissionTemplates
         ' The administration template has no requests or direct keys; BuildPlan grants its keys
         ' from the catalog instead.
         add(AdministrationTemplate, "General", "تبقى حدود الترخيص والنشاط والدفاتر الأصلية نافذة.",
-            VelratoPermissionDataScope.All)
+            SilaPermissionDataScope.All)
 
         Dim cashier = add("كاشير", "Invoices", "لا بيع آجل ولا مردود ولا تغيير سعر ولا خصم ولا حذف أو اعتماد أو فتح قفل؛ مستنداته ووردياته فقط.",
-                          VelratoPermissionDataScope.Own)
+                          SilaPermissionDataScope.Own)
         Documents(cashier, "sales.invoice", "Access View Create Print")
         Documents(cashier, "receipts.collection", "Access View Create Print")
         Keys(cashier, "sales.cashinvoice.access sales.showprice.access sales.customer.access " _
@@ -56,7 +56,7 @@ Public NotInheritable Class VelratoPermissionTemplates
         cashier.WorkNeeds = "خزينة في بطاقة المستخدم (للبيع النقدي)، ودفتر مبيعات نقطة بيع أو دفتر الفرع."
 
         Dim sales = add("موظف المبيعات", "Invoices", "لا تغيير سعر ولا حذف ولا اعتماد ولا تعديل معتمد ولا فتح قفل؛ مستنداته فقط وخصم حتى 5٪.",
-                        VelratoPermissionDataScope.Own)
+                        SilaPermissionDataScope.Own)
         Documents(sales, "sales.invoice sales.order", "Access View Create EditDraft Print")
         Documents(sales, "sales.return", "Access View Create Print")
         Documents(sales, "receipts.collection", "Access View Create Print")
@@ -69,7 +69,7 @@ Public NotInheritable Class VelratoPermissionTemplates
         sales.WorkNeeds = "خزينة في بطاقة المستخدم للبيع النقدي، ومخزن افتراضي."
 
         Dim salesManager = add("مدير المبيعات", "Invoices", "لا تكلفة أو أرباح الشركة ولا مشتريات ولا فتح قفل ولا إدارة مستخدمين؛ مستندات القسم المخصص وخصم حتى 20٪.",
-                               VelratoPermissionDataScope.Assigned)
+                               SilaPermissionDataScope.Assigned)
         Documents(salesManager, "sales.invoice sales.return sales.order",
                   "Access View Create EditDraft Delete Print Approve Lock")
         Documents(salesManager, "receipts.collection", "Access View Create Approve Print")
@@ -82,7 +82,7 @@ Public NotInheritable Class VelratoPermissionTemplates
         salesManager.WorkNeeds = "خزينة ومخزن افتراضيان في بطاقة المستخدم."
 
         Dim purchases = add("موظف المشتريات", "Invoices", "لا حذف ولا اعتماد ولا تعديل معتمد ولا فتح قفل ولا أرباح الشركة؛ مستنداته فقط.",
-                            VelratoPermissionDataScope.Own)
+                            SilaPermissionDataScope.Own)
         Documents(purchases, "purchases.invoice purchases.order", "Access View Create EditDraft Print")
         Documents(purchases, "purchases.return", "Access View Create Print")
         Keys(purchases, "purchases.supplier.access sales.showprice.access")
@@ -90,7 +90,7 @@ Public NotInheritable Class VelratoPermissionTemplates
         purchases.WorkNeeds = "مخزن افتراضي في بطاقة المستخدم."
 
         Dim purchasesManager = add("مدير المشتريات", "Invoices", "لا أرباح الشركة ولا مبيعات ولا فتح قفل ولا إدارة مستخدمين؛ مستندات القسم المخصص.",
-                                   VelratoPermissionDataScope.Assigned)
+                                   SilaPermissionDataScope.Assigned)
         Documents(purchasesManager, "purchases.invoice purchases.return purchases.order",
                   "Access View Create EditDraft Delete Print Approve Lock")
         Documents(purchasesManager, "receipts.payment", "Access View Create Print")
@@ -101,7 +101,7 @@ Public NotInheritable Class VelratoPermissionTemplates
         purchasesManager.WorkNeeds = "مخزن وخزينة افتراضيان في بطاقة المستخدم."
 
         Dim cashManager = add("أمين الصندوق", "Receipts", "لا حذف أو فتح قفل أو كشف تكلفة؛ يعمل في الخزائن والدفاتر المخصصة فقط.",
-                              VelratoPermissionDataScope.Assigned)
+                              SilaPermissionDataScope.Assigned)
         Documents(cashManager, "receipts.collection receipts.payment receipts.transfer",
                   "Access View Create EditDraft Approve Print")
         Documents(cashManager, "receipts.cashsettlement receipts.cardsettlement",
@@ -112,13 +112,13 @@ Public NotInheritable Class VelratoPermissionTemplates
         cashManager.WorkNeeds = "خزينة في بطاقة المستخدم."
 
         Dim collector = add("المحصّل", "Receipts", "لا مدفوعات أو تعديل مستند محفوظ أو حذف؛ مستنداته ودفاتره المخصصة فقط.",
-                            VelratoPermissionDataScope.Own)
+                            SilaPermissionDataScope.Own)
         Documents(collector, "receipts.collection", "Access View Create Approve Print")
         Keys(collector, "accounting.accountmovement.access")
         collector.WorkNeeds = "خزينة في بطاقة المستخدم."
 
         Dim accountant = add("المحاسب", "Accounting", "لا اعتماد فواتير أو فتح قفل، ولا إدارة مستخدمين أو تفاصيل المرتبات.",
-                             VelratoPermissionDataScope.All)
+                             SilaPermissionDataScope.All)
         Documents(accountant, "accounting.journal", "Access View Create EditDraft Delete Print")
         Documents(accountant, "sales.invoice sales.return sales.order purchases.invoice purchases.return purchases.order receipts.collection receipts.payment receipts.transfer inventory.opening inventory.memo inventory.receipt inventory.issue workorders.production",
                   "Access View Print")
@@ -129,7 +129,7 @@ Public NotInheritable Class VelratoPermissionTemplates
              & "accounting.changecostcenter.access sales.showprice.access")
 
         Dim auditor = add("المراجع المالي", "Accounting", "لا إنشاء أو تعديل أو حذف، ولا إدارة مستخدمين أو إعدادات.",
-                          VelratoPermissionDataScope.All)
+                          SilaPermissionDataScope.All)
         Documents(auditor, "sales.invoice sales.return sales.order purchases.invoice purchases.return purchases.order " _
                   & "inventory.opening inventory.memo inventory.receipt inventory.issue accounting.journal workorders.production " _
                   & "receipts.collection receipts.payment receipts.transfer " _
@@ -143,12 +143,12 @@ Public NotInheritable Class VelratoPermissionTemplates
              & "projects.movement.access sales.showprice.access")
 
         Dim salesView = add("المبيعات — عرض وطباعة", "Invoices", "عرض وطباعة فقط؛ لا إنشاء أو تعديل أو حذف أو اعتماد أو تكلفة أو أرباح.",
-                            VelratoPermissionDataScope.Assigned)
+                            SilaPermissionDataScope.Assigned)
         Documents(salesView, "sales.invoice sales.return sales.order", "Access View Print")
         Keys(salesView, "sales.reports.access accounting.accountmovement.access")
 
         Dim branchManager = add("مدير الفرع", "Invoices", "لا إدارة مستخدمين أو إعدادات ولا فتح قفل ولا أرباح الشركة كلها؛ مستندات فرعه ودفاتره وخصم حتى 25٪.",
-                                VelratoPermissionDataScope.Assigned)
+                                SilaPermissionDataScope.Assigned)
         Documents(branchManager, "sales.invoice sales.return sales.order purchases.invoice purchases.return purchases.order",
                   "Access View Create EditDraft Delete Print Approve Lock")
         Documents(branchManager, "receipts.collection receipts.payment receipts.transfer",
@@ -169,7 +169,7 @@ Public NotInheritable Class VelratoPermissionTemplates
         branchManager.WorkNeeds = "الفرع الأصلي وخزينة ومخزن افتراضيان في بطاقة المستخدم."
 
         Dim storeKeeper = add("أمين المخزن", "Inventory", "لا أسعار أو تكلفة أو تعديل محفوظ أو حذف أو فتح قفل؛ كميات المخازن المخصصة فقط.",
-                              VelratoPermissionDataScope.Assigned)
+                              SilaPermissionDataScope.Assigned)
         Documents(storeKeeper, "inventory.opening inventory.memo inventory.receipt inventory.issue",
                   "Access View Create Approve Print")
         Keys(storeKeeper, "inventory.itemmovement.access inventory.stockmovement.access " _
@@ -177,55 +177,55 @@ Public NotInheritable Class VelratoPermissionTemplates
         storeKeeper.WorkNeeds = "مخزن افتراضي في بطاقة المستخدم."
 
         Dim counter = add("موظف الجرد", "Inventory", "لا اعتماد تصحيح قيمة أو كشف تكلفة؛ مسودات الجرد وفروق الكميات فقط.",
-                          VelratoPermissionDataScope.Assigned)
+                          SilaPermissionDataScope.Assigned)
         Documents(counter, "inventory.count inventory.countmemo", "Access View Create EditDraft Print")
         Keys(counter, "inventory.balance.access")
 
         Dim productionUser = add("موظف الإنتاج", "WorkOrders", "لا اعتماد أو كشف تكلفة؛ مسودات الإنتاج وأوامر العمل والكميات المطلوبة فقط.",
-                                 VelratoPermissionDataScope.Own)
+                                 SilaPermissionDataScope.Own)
         Documents(productionUser, "workorders.production workorders.order", "Access View Create EditDraft Print")
         Keys(productionUser, "workorders.reports.access")
         Dim productionManager = add("مشرف الإنتاج", "WorkOrders", "لا أرباح الشركة أو حذف أو إلغاء اعتماد أو فتح قفل؛ تكلفة الإنتاج المسموحة فقط.",
-                                    VelratoPermissionDataScope.Assigned)
+                                    SilaPermissionDataScope.Assigned)
         Documents(productionManager, "workorders.production workorders.order inventory.receipt inventory.issue",
                    "Access View Create EditDraft Print Approve")
         Keys(productionManager, "workorders.reports.access")
 
         Dim reception = add("الاستقبال الطبي", "Hospital",
             "يدخل ملف المريض ويعدّله وملف الدخول وفاتورة الخدمة (دخولًا فقط)؛ لا حذف ملف المريض ولا إنشاء فاتورة الخدمة ولا تعديلها ولا طباعتها ولا إيصال الزيارة (دور مالي صريح) ولا ملاحظات سريرية. المواعيد والزيارات بلا مفاتيح مستقلة بعد.",
-            VelratoPermissionDataScope.Assigned)
+            SilaPermissionDataScope.Assigned)
         Documents(reception, "hospital.patient", "Access Edit")
         Documents(reception, "hospital.admission hospital.invoice", "Access")
 
         Dim healthBilling = add("الفوترة الطبية", "Hospital",
             "يدخل فاتورة الخدمة فينشئها ويطبعها، وإيصال الزيارة والعمليات (دخولًا)؛ لا تعديل فاتورة محفوظة ولا حذفها ولا قفلها ولا فتح قفلها (مفاتيح مستقلة بمنح صريح)، ولا ملاحظات أو نتائج سريرية ولا تكلفة.",
-            VelratoPermissionDataScope.Assigned)
+            SilaPermissionDataScope.Assigned)
         Documents(healthBilling, "hospital.invoice", "Access View Create Print")
         Documents(healthBilling, "hospital.visitreceipt hospital.operations", "Access")
 
         Dim physician = add("الطبيب", "Hospital", "يدخل ملف المريض وملف الدخول والعمليات ونتائج المختبر فقط؛ لا تعديل ملف المريض ولا صلاحيات مالية. الملاحظات والأوامر والوصفات بلا مفاتيح مستقلة بعد.",
-                            VelratoPermissionDataScope.Assigned)
+                            SilaPermissionDataScope.Assigned)
         Documents(physician, "hospital.patient hospital.admission hospital.operations hospital.lab", "Access")
 
         Dim nursing = add("التمريض", "Hospital", "يدخل ملف المريض ومحطة التمريض فقط؛ لا فوترة ولا اعتماد طبيب ولا تعديل ملف المريض. الملاحظات والخطة التمريضية بلا مفاتيح مستقلة بعد.",
-                          VelratoPermissionDataScope.Assigned)
+                          SilaPermissionDataScope.Assigned)
         Documents(nursing, "hospital.patient hospital.nursing", "Access")
 
         Dim labTech = add("فني المختبر", "Hospital",
             "يدخل نتائج المختبر فقط؛ لا إعداد أجهزة وقوالب ولا مالية. إنشاء النتيجة وتعديلها واعتمادها وإلغاء اعتمادها وطباعتها المعتمدة وسجل مراجعتها بلا مفاتيح مستقلة بعد، فالقالبان متطابقان حاليًا.",
-            VelratoPermissionDataScope.Assigned)
+            SilaPermissionDataScope.Assigned)
         ' This template requests only Access on hospital.lab, the same as the lab reviewer, so
         ' both produce identical plans.
         Documents(labTech, "hospital.lab", "Access")
 
         Dim labReviewer = add("مراجع المختبر", "Hospital",
             "يدخل نتائج المختبر فقط؛ لا إعداد أجهزة وقوالب ولا مالية. اعتماد النتيجة وإلغاء اعتمادها وسجل مراجعتها بلا مفاتيح مستقلة بعد، فالقالبان متطابقان حاليًا.",
-            VelratoPermissionDataScope.Assigned)
+            SilaPermissionDataScope.Assigned)
         Documents(labReviewer, "hospital.lab", "Access")
 
         Dim assets = add("مسؤول الأصول", "FixedAssets",
             "يدخل شاشات الأصول الخمس (الأنواع والبطاقة والحركات والإهلاك والاستبعاد) وتقارير الأصول فقط؛ ما يُفعل داخل كل شاشة (ومنه الترحيل) يتبع دخولها لا مفتاحًا مستقلًا. لا تحويل المخزون إلى أصل ولا حذف حركة أصل.",
-            VelratoPermissionDataScope.Assigned)
+            SilaPermissionDataScope.Assigned)
         Documents(assets, "fixedassets.fixedassettypes fixedassets.fixedassetcard " _
             & "fixedassets.fixedassetmovement fixedassets.fixedassetdepreciation " _
             & "fixedassets.fixedassetdisposal", "Access")
@@ -233,7 +233,7 @@ Public NotInheritable Class VelratoPermissionTemplates
 
         Dim payroll = add("مسؤول المرتبات", "Payroll",
             "يدخل كشف المرتبات فقط؛ الإنشاء والترحيل داخله يتبعان دخول الشاشة لا مفتاحًا مستقلًا. لا بطاقات موظفين (لا مفتاح لها بعد) ولا أرباح الشركة.",
-            VelratoPermissionDataScope.Assigned)
+            SilaPermissionDataScope.Assigned)
         Documents(payroll, "payroll.run", "Access")
 
         Return result

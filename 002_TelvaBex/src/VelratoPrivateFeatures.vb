@@ -131,7 +131,7 @@ Friend NotInheritable Class VelratoPrivateFeatures
 
     Private Shared Async Function RefreshCoreAsync() As Task
         If Not String.Equals(System.Convert.ToString(TelvaBexModule.SystemTypeName), System.Convert.ToString(TelvaBexModule.VelratoName), StringComparison.OrdinalIgnoreCase) Then Return
-        Dim work As VelratoLicenseWork = Nothing
+        Dim work As SilaLicenseWork = Nothing
         Try
             work = VelratoActivationRuntime.CaptureLicenseWork()
             ' Only an allowed, non-managed Perpetual license needs the web refresh.

@@ -544,7 +544,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
         ' Unrestricted viewing needs scope All on every one of the five receipt resources. Missing
         ' any one limits rows to documents saved by the current user.
         Dim canViewAllReceipts As Boolean = VelratoPermissionEvaluator.AllResourcesHaveScope(
-            VelratoPermissionDataScope.All,
+            SilaPermissionDataScope.All,
             "receipts.collection",
             "receipts.payment",
             "receipts.transfer",

@@ -310,7 +310,7 @@ Public NotInheritable Class VelratoStartupCoordinator
         If mainForm Is Nothing OrElse mainForm.IsDisposed Then Return
         Dim refreshCancellation As CancellationTokenSource
         Dim refreshGeneration As Integer
-        Dim licenseWork As VelratoLicenseWork
+        Dim licenseWork As SilaLicenseWork
         SyncLock SilentLicenseRefreshLock
             ' Prior generation results may not revoke the newer work in the same UI session.
             If _silentLicenseRefreshCancellation IsNot Nothing Then _silentLicenseRefreshCancellation.Cancel()

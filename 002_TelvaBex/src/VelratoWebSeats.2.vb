@@ -81,7 +81,7 @@ Public NotInheritable Class VelratoWebSeats
             Trace.WriteLine("Cloud route not ready for user seats.")
         End Try
 
-        Dim lic As VelratoLicenseWork = VelratoActivationRuntime.CaptureLicenseWork()
+        Dim lic As SilaLicenseWork = VelratoActivationRuntime.CaptureLicenseWork()
 
         If lic IsNot Nothing AndAlso lic.Route = VelratoLicenseRoute.Grouped Then Return New VelratoWebGroupedSeatTransport
         ' نظام قديم له ترخيص مقاعد دائم.

@@ -204,7 +204,7 @@ Public NotInheritable Class VelratoWebPerpetualSeatTransport
     Public ReadOnly Property IdentityKey() As String
 
     Public Sub New()
-        Dim work As VelratoLicenseWork = VelratoActivationRuntime.CaptureLicenseWork()
+        Dim work As SilaLicenseWork = VelratoActivationRuntime.CaptureLicenseWork()
         ' Example: Epoch 3 with key code " ab12 " gives "perpetual|3|AB12". If no license work
         ' is captured, the epoch part is "0".
         IdentityKey = "perpetual|" &

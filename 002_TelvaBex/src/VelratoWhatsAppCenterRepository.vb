@@ -38,7 +38,7 @@ Friend NotInheritable Class VelratoWhatsAppCenterRepository
                         .DeviceConfigId = reader.GetInt64(0), .DeviceFingerprint = deviceFingerprint, .Exists = True,
                         .Mode = CType(reader.GetInt32(1), VelratoWhatsAppDeviceMode), .DispatcherFingerprint = Value(reader, 2),
                         .OriginalFingerprint = Value(reader, 3), .SessionId = Value(reader, 4), .ConnectedNumber = Value(reader, 5),
-                        .SessionStatus = CType(reader.GetInt32(6), VelratoWhatsAppSessionStatus), .PendingRemoteCleanupSessionId = Value(reader, 7),
+                        .SessionStatus = CType(reader.GetInt32(6), SilaWhatsAppSessionStatus), .PendingRemoteCleanupSessionId = Value(reader, 7),
                         .PendingLocalCleanupSessionId = Value(reader, 8), .IsEnabled = reader.GetBoolean(9),
                         .CreatedByUser = If(reader.IsDBNull(10), New Long?(), reader.GetInt64(10)),
                         .UpdatedByUser = If(reader.IsDBNull(11), New Long?(), reader.GetInt64(11)),
@@ -368,7 +368,7 @@ Friend NotInheritable Class VelratoWhatsAppCenterRepository
         End Using
     End Function
 
-    Public Sub UpdateSessionStatus(device As String, status As VelratoWhatsAppSessionStatus, userId As Long)
+    Public Sub UpdateSessionStatus(device As String, status As SilaWhatsAppSessionStatus, userId As Long)
         ' No version check applies here. The last writer wins, and the call fails only when the
         ' device row is absent.
         If Execute("UPDATE dbo.TblWhatsAppDeviceConfig SET SessionStatus=@Status,UpdatedByUser=@User,UpdatedAtUtc=SYSUTCDATETIME() WHERE DeviceFingerprint=@Device",
@@ -377,7 +377,7 @@ Friend NotInheritable Class VelratoWhatsAppCenterRepository
     End Sub
 
     Public Sub UpdateSessionMetadata(device As String, sessionId As String, expectedRowVersion As Byte(),
-                                     connectedNumber As String, status As VelratoWhatsAppSessionStatus, userId As Long)
+                                     connectedNumber As String, status As SilaWhatsAppSessionStatus, userId As Long)
         ' The update needs the row to be bound to the same session and unchanged since it was
         ' read. Otherwise it affects 0 rows and throws.
         If expectedRowVersion Is Nothing OrElse expectedRowVersion.Length = 0 Then Throw New InvalidOperationException("WA_SESSION_BINDING_CHANGED")

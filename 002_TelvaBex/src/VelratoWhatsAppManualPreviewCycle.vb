@@ -18,7 +18,7 @@ Public NotInheritable Class VelratoWhatsAppImportRow
     Public Sub New()
         ' Each row gets its own id, even when rows share an account or phone.
         ImportRowId = Guid.NewGuid()
-        PhoneVerificationState = VelratoWhatsAppPhoneVerificationState.NotRequested
+        PhoneVerificationState = SilaWhatsAppPhoneVerificationState.NotRequested
     End Sub
 
     Public Property ImportRowId As Guid
@@ -31,7 +31,7 @@ Public NotInheritable Class VelratoWhatsAppImportRow
     Public Property Selected As Boolean
     Public Property IsEligible As Boolean
     Public Property ExclusionReason As String
-    Public Property PhoneVerificationState As VelratoWhatsAppPhoneVerificationState
+    Public Property PhoneVerificationState As SilaWhatsAppPhoneVerificationState
     Public Property EnqueueOutcome As String
     Public Property JobStatus As String
     Public Property ProviderStatus As String
@@ -92,7 +92,7 @@ Public NotInheritable Class VelratoWhatsAppSafeExportRow
     Public Property Name As String
     Public Property E164 As String
     Public Property Eligibility As Boolean
-    Public Property PhoneVerificationState As VelratoWhatsAppPhoneVerificationState
+    Public Property PhoneVerificationState As SilaWhatsAppPhoneVerificationState
     Public Property JobStatus As String
     Public Property ProviderStatus As String
     Public Property DiagnosticCode As String

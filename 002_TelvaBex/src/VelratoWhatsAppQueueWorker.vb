@@ -118,9 +118,9 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
     ''' Unknown is never written, and neither is anything when the store is not a status sink.
     ''' </summary>
     Private Sub RecordStatus(device As SilaWhatsAppDeviceConfiguration,
-                             status As VelratoWhatsAppSessionStatus)
+                             status As SilaWhatsAppSessionStatus)
         Dim sink = TryCast(_store, IVelratoWhatsAppSessionStatusSink)
-        If sink Is Nothing OrElse device Is Nothing OrElse status = VelratoWhatsAppSessionStatus.Unknown Then Return
+        If sink Is Nothing OrElse device Is Nothing OrElse status = SilaWhatsAppSessionStatus.Unknown Then Return
         Try
             sink.RecordSessionStatus(device.DeviceFingerprint, device.SessionId, status)
         Catch
@@ -376,7 +376,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
         ' Only StandaloneManual and SharedQueueDispatcher devices dispatch. A SharedQueueMember
         ' device, or any other mode, never claims jobs here.
         If device.Mode = VelratoWhatsAppDeviceMode.SharedQueueMember Then Return False
-        If device.Mode <> VelratoWhatsAppDeviceMode.StandaloneManual AndAlso
+        If device.Mode <> VelratoWhatsAppDeviceMode.Independent AndAlso
            device.Mode <> VelratoWhatsAppDeviceMode.SharedQueueDispatcher Then Return False
         If RecoveryPending(device.SessionId) Then Return False
         Dim now = _clock.UtcNow()
@@ -483,7 +483,7 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
                 ' Any non-null status, including a disconnected one, is recorded before the
                 ' connected check.
                 If connectionStatus IsNot Nothing Then RecordStatus(device, connectionStatus.Status)
-                If connectionStatus Is Nothing OrElse connectionStatus.Status <> VelratoWhatsAppSessionStatus.Connected Then
+                If connectionStatus Is Nothing OrElse connectionStatus.Status <> SilaWhatsAppSessionStatus.Connected Then
                     _store.ReturnClaimForSessionRecovery(job.OutboxId, VelratoWhatsAppJobStatus.Claimed,
                                                          job.LeaseToken, _clock.UtcNow(),
                                                          "WA_SESSION_NOT_CONNECTED", "جلسة واتساب غير متصلة بعد؛ سيستأنف الإرسال تلقائيًا بعد الربط.")
@@ -868,14 +868,14 @@ Public NotInheritable Class VelratoWhatsAppQueueWorker
             If String.IsNullOrWhiteSpace(sessionKey) Then Return
             Dim status As SilaWhatsAppSessionStatusResult =
                 Await _provider.GetSessionStatusAsync(sessionKey, cancellationToken).ConfigureAwait(False)
-            RecordStatus(device, If(status Is Nothing, VelratoWhatsAppSessionStatus.Unknown, status.Status))
+            RecordStatus(device, If(status Is Nothing, SilaWhatsAppSessionStatus.Unknown, status.Status))
         Catch ex As VelratoWhatsAppProviderException When String.Equals(
               ex.DiagnosticCode, "WA_SESSION_NOT_FOUND", StringComparison.Ordinal) AndAlso
               Not TypeOf _provider Is ISilaWhatsAppCloudBrokerProvider
             ' The configured session was not found by a local provider, so show it as disconnected.
             ' The cloud broker omits disconnected sessions from its list, so there the absence
             ' is not read as disconnected.
-            RecordStatus(device, VelratoWhatsAppSessionStatus.Disconnected)
+            RecordStatus(device, SilaWhatsAppSessionStatus.Disconnected)
         Catch
             ' Idle status display is informative only.
         End Try

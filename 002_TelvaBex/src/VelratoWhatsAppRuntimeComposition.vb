@@ -34,7 +34,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
                     .UserMessageArabic = "هذا الإجراء يعمل مع الاتصال بالشركة."
                 }
             End If
-            Dim selectedLicense As VelratoLicenseWork = VelratoActivationRuntime.CaptureLicenseWork()
+            Dim selectedLicense As SilaLicenseWork = VelratoActivationRuntime.CaptureLicenseWork()
             Dim connectionString = CurrentConnectionString()
             authenticatedUser = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
             ' This is a closure, not a value. It is called once now for the access check and again
@@ -163,7 +163,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
     ''' Each call takes the licence permission gate. It holds only while the captured licence
     ''' selection is still current, the same user is signed in, and WhatsApp form access is granted.
     ''' </summary>
-    Friend Shared Function CreateOwnerEntitlement(selection As VelratoLicenseWork,
+    Friend Shared Function CreateOwnerEntitlement(selection As SilaLicenseWork,
                                                   authenticatedUser As Long) As Func(Of Boolean)
         Return Function()
                    SyncLock VelratoActivationRuntime.LicensePermissionGate
@@ -175,7 +175,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
     End Function
 
     Friend Shared Function CreateResourceAuthorization(provider As ISilaWhatsAppProvider,
-                                                       selection As VelratoLicenseWork,
+                                                       selection As SilaLicenseWork,
                                                        entitlement As Func(Of Boolean)) As VelratoWhatsAppResourceAuthorization
         ' Legacy licences get no per-phone resource authorization.
         If selection.Route = VelratoLicenseRoute.Legacy Then Return Nothing
@@ -188,7 +188,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
             Function() As VelratoWhatsAppResourceAuthorization
                 ' The factory throws WA_RESOURCE_SEAT_REQUIRED when the selection is stale or
                 ' entitlement is gone.
-                Dim acquireWork As VelratoLicenseWork
+                Dim acquireWork As SilaLicenseWork
                 SyncLock VelratoActivationRuntime.LicensePermissionGate
                     If Not VelratoActivationRuntime.IsLicenseSelectionCurrent(selection) OrElse
                        Not entitlement() Then

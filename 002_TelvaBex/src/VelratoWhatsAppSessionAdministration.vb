@@ -89,7 +89,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
         If Not state.IsEnabled Then
             Throw New InvalidOperationException("WA_DEVICE_DISABLED")
         End If
-        If (state.Mode <> VelratoWhatsAppDeviceMode.NotConfigured AndAlso
+        If (state.Mode <> VelratoWhatsAppDeviceMode.Independent AndAlso
             state.Mode <> VelratoWhatsAppDeviceMode.SharedQueueDispatcher) Then
             Throw New InvalidOperationException("WA_DEVICE_NOT_DISPATCHER")
         End If
@@ -349,7 +349,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
             RequireAdministrator(expectedUser)
             Dim state = _stateReader()
             Return state IsNot Nothing AndAlso state.Exists AndAlso state.IsEnabled AndAlso
-                (state.Mode = VelratoWhatsAppDeviceMode.NotConfigured OrElse state.Mode = VelratoWhatsAppDeviceMode.SharedQueueDispatcher) AndAlso
+                (state.Mode = VelratoWhatsAppDeviceMode.Independent OrElse state.Mode = VelratoWhatsAppDeviceMode.SharedQueueDispatcher) AndAlso
                String.Equals(state.SessionId, sessionId, StringComparison.Ordinal) AndAlso
                String.IsNullOrWhiteSpace(state.PendingRemoteCleanupSessionId) AndAlso
                String.IsNullOrWhiteSpace(state.PendingLocalCleanupSessionId) AndAlso
@@ -402,7 +402,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
         If Not state.IsEnabled Then
             Throw New InvalidOperationException("WA_DEVICE_DISABLED")
         End If
-        If state.Mode <> VelratoWhatsAppDeviceMode.NotConfigured AndAlso state.Mode <> VelratoWhatsAppDeviceMode.SharedQueueDispatcher Then
+        If state.Mode <> VelratoWhatsAppDeviceMode.Independent AndAlso state.Mode <> VelratoWhatsAppDeviceMode.SharedQueueDispatcher Then
             Throw New InvalidOperationException("WA_DEVICE_NOT_DISPATCHER")
         End If
         If String.IsNullOrWhiteSpace(state.SessionId) Then
@@ -428,7 +428,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
         Dim state = _stateReader()
         If state Is Nothing OrElse Not state.Exists Then Throw New InvalidOperationException("WA_DEVICE_STATE_MISSING")
         If Not state.IsEnabled Then Throw New InvalidOperationException("WA_DEVICE_DISABLED")
-        If state.Mode <> VelratoWhatsAppDeviceMode.NotConfigured AndAlso state.Mode <> VelratoWhatsAppDeviceMode.SharedQueueDispatcher Then
+        If state.Mode <> VelratoWhatsAppDeviceMode.Independent AndAlso state.Mode <> VelratoWhatsAppDeviceMode.SharedQueueDispatcher Then
             Throw New InvalidOperationException("WA_DEVICE_NOT_DISPATCHER")
         End If
         If Not String.IsNullOrWhiteSpace(state.SessionId) Then Throw New InvalidOperationException("WA_SESSION_ALREADY_EXISTS")
@@ -491,7 +491,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
         Dim state = _stateReader()
         If state Is Nothing OrElse Not state.Exists Then Throw New InvalidOperationException("WA_DEVICE_STATE_MISSING")
         If Not state.IsEnabled Then Throw New InvalidOperationException("WA_DEVICE_DISABLED")
-        If state.Mode <> VelratoWhatsAppDeviceMode.NotConfigured AndAlso state.Mode <> VelratoWhatsAppDeviceMode.SharedQueueDispatcher Then
+        If state.Mode <> VelratoWhatsAppDeviceMode.Independent AndAlso state.Mode <> VelratoWhatsAppDeviceMode.SharedQueueDispatcher Then
             Throw New InvalidOperationException("WA_DEVICE_NOT_DISPATCHER")
         End If
         If String.IsNullOrWhiteSpace(state.SessionId) Then Throw New InvalidOperationException("WA_SESSION_NOT_CONFIGURED")
@@ -683,7 +683,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
             ' For a connected session with resource authorization, the number stored and returned
             ' comes from authorizing the routing credential. It replaces the number shown in the
             ' preview.
-            If preview.Status = VelratoWhatsAppSessionStatus.Connected AndAlso resourceScope IsNot Nothing Then
+            If preview.Status = SilaWhatsAppSessionStatus.Connected AndAlso resourceScope IsNot Nothing Then
                 Dim scopedCredential = Await resourceScope.AuthorizeAsync(
                     routingCredential,
                     cancellationToken).ConfigureAwait(False)
@@ -859,7 +859,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
             Dim qrTimeout As InvalidOperationException = Nothing
 
             ' The QR fetch is limited to 30 seconds and is also cancelled by the caller's token.
-            If effectiveStatus <> VelratoWhatsAppSessionStatus.Connected Then
+            If effectiveStatus <> SilaWhatsAppSessionStatus.Connected Then
                 Using qrTimeoutSource = CancellationTokenSource.CreateLinkedTokenSource(cancellationToken)
                     qrTimeoutSource.CancelAfter(TimeSpan.FromSeconds(30))
                     Try
@@ -887,10 +887,10 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
                 ' Disconnected plus a QR becomes NeedScan. With no QR, the provider status is kept
                 ' as is.
                 If Not (String.IsNullOrWhiteSpace(qrPayload) OrElse
-                   effectiveStatus = VelratoWhatsAppSessionStatus.Connecting OrElse
-                   effectiveStatus = VelratoWhatsAppSessionStatus.NeedScan OrElse
-                   effectiveStatus = VelratoWhatsAppSessionStatus.NeedPasskey) Then
-                    effectiveStatus = VelratoWhatsAppSessionStatus.NeedScan
+                   effectiveStatus = SilaWhatsAppSessionStatus.Connecting OrElse
+                   effectiveStatus = SilaWhatsAppSessionStatus.NeedScan OrElse
+                   effectiveStatus = SilaWhatsAppSessionStatus.NeedPasskey) Then
+                    effectiveStatus = SilaWhatsAppSessionStatus.NeedScan
                 End If
             Else
                 ' A connected session never returns a QR.
@@ -901,7 +901,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
             Dim seatRefusal As VelratoWhatsAppSeatRefusedException = Nothing
             ' Seat authorization only runs for a connected session when resource authorization is
             ' configured. A refusal is held so the status is still written.
-            If effectiveStatus = VelratoWhatsAppSessionStatus.Connected AndAlso resourceScope IsNot Nothing Then
+            If effectiveStatus = SilaWhatsAppSessionStatus.Connected AndAlso resourceScope IsNot Nothing Then
                 If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
                 Try
                     Dim scopedCredential = Await LoadSessionKeyAsync(expected.SessionId).ConfigureAwait(False)
@@ -967,7 +967,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
                 If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
                 Dim detectedNumber As String = Nothing
                 Dim seatRefusal As VelratoWhatsAppSeatRefusedException = Nothing
-                If status IsNot Nothing AndAlso status.Status = VelratoWhatsAppSessionStatus.Connected AndAlso
+                If status IsNot Nothing AndAlso status.Status = SilaWhatsAppSessionStatus.Connected AndAlso
                    resourceScope IsNot Nothing Then
                     If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()
                     Try
@@ -1118,7 +1118,7 @@ Friend NotInheritable Class VelratoWhatsAppSessionAdministration
             Dim provider = RequireCapability(Of ISilaWhatsAppSessionAdministrationProvider)()
             Dim expected = RequireNormalState(expectedUser)
             ' The stored status must be Connected; no status is written after the restart.
-            If expected.SessionStatus <> VelratoWhatsAppSessionStatus.Connected Then
+            If expected.SessionStatus <> SilaWhatsAppSessionStatus.Connected Then
                 Throw New InvalidOperationException("WA_SESSION_RESTART_REQUIRES_CONNECTED")
             End If
             If resourceScope IsNot Nothing Then resourceScope.EnsureCurrent()

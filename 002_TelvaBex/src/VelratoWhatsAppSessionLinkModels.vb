@@ -8,7 +8,7 @@ Public NotInheritable Class VelratoWhatsAppSessionLinkPreview
     Public Property SessionId As String
     Public Property Name As String
     Public Property PhoneNumber As String
-    Public Property Status As VelratoWhatsAppSessionStatus
+    Public Property Status As SilaWhatsAppSessionStatus
     Public Property CurrentSessionId As String
     Public Property CurrentPhoneNumber As String
     Public Property ReplacesOtherSession As Boolean
@@ -26,7 +26,7 @@ End Class
 ''' </summary>
 Public NotInheritable Class VelratoWhatsAppSessionLinkResult
     Public Property SessionId As String
-    Public Property Status As VelratoWhatsAppSessionStatus
+    Public Property Status As SilaWhatsAppSessionStatus
     Public Property PhoneNumber As String
     Public Property MovedMessages As Integer
 End Class

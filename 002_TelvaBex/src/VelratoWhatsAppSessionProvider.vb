@@ -11,7 +11,7 @@ End Class
 ''' <summary>Automatic session result.</summary>
 Public NotInheritable Class VelratoWhatsAppSessionDetails
     Public Property SessionId As String
-    Public Property Status As VelratoWhatsAppSessionStatus
+    Public Property Status As SilaWhatsAppSessionStatus
     Public Property PhoneNumber As String
     Public Property ApiKey As String
 
@@ -31,7 +31,7 @@ Public NotInheritable Class VelratoWhatsAppRemoteSessionSummary
     Public Property SessionId As String
     Public Property Name As String
     Public Property PhoneNumber As String
-    Public Property Status As VelratoWhatsAppSessionStatus
+    Public Property Status As SilaWhatsAppSessionStatus
 
     ''' <summary>
     ''' Shows only SessionId, matching the details type.

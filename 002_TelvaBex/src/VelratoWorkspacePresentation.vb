@@ -1320,7 +1320,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
         ' Unless every listed sales and purchase resource has the All data scope, rows are limited
         ' to documents saved by this user. Reservations (FatoraType=2) stay visible to everyone.
         If Not VelratoPermissionEvaluator.AllResourcesHaveScope(
-            VelratoPermissionDataScope.All,
+            SilaPermissionDataScope.All,
             New String() {"sales.invoice", "sales.return", "sales.order",
             "purchases.invoice", "purchases.return", "purchases.order"}) Then
             text.Append(" AND (").Append(alias_).Append("SaveUser=").Append(userId.ToString(CultureInfo.InvariantCulture))
@@ -1347,7 +1347,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
         ' The own-records restriction for work orders is skipped for user id 0.
         If userId <> 0 AndAlso
            Not VelratoPermissionEvaluator.AllResourcesHaveScope(
-               VelratoPermissionDataScope.All,
+               SilaPermissionDataScope.All,
                New String() {"workorders.order",
                "workorders.production"}) Then
             text.Append(" AND ISNULL(").Append(alias_).Append("SaveUser,0)=").Append(userId.ToString(CultureInfo.InvariantCulture))

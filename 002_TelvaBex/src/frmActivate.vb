@@ -9,7 +9,7 @@ Public Class frmActivate
     ReadOnly _cloudTenantId As Guid
     ReadOnly _cloudGeneration As Integer
     ReadOnly _entryProduct As String
-    Private _entryWork As VelratoLicenseWork
+    Private _entryWork As SilaLicenseWork
     ReadOnly _entryCompanyName As String
     ReadOnly _entryCancellation As New System.Threading.CancellationTokenSource
     Private _cloudBusy As Boolean
@@ -809,7 +809,7 @@ Public Class frmActivate
         End Try
     End Sub
 
-    Private _discovery As VelratoLicenseDiscovery
+    Private _discovery As SilaLicenseDiscovery
     Private _selectedBusiness As Guid
     Private _lockedBusinessId As Guid
     Private _enteredCode As String

@@ -196,7 +196,7 @@ Public Class frmActivationInfo
 
         ' Runs on the worker thread and must not touch controls. The licence work passed in was
         ' captured on the UI thread.
-        RefreshResult = VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Manual, 8, TryCast(e.Argument, VelratoLicenseWork))
+        RefreshResult = VelratoActivationRuntime.TryRefreshLicenseOnline(SilaLicenseRefreshMode.Manual, 8, TryCast(e.Argument, SilaLicenseWork))
         e.Result = RefreshResult
     End Sub
 

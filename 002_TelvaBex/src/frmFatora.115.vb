@@ -179,7 +179,7 @@ Partial Public Class FrmFatora
                 rptFatora.Parameters("FatoraNote").Value = GetPrintText(savedPrintReadContext.SavedHeaderRow, "FatoraNote", "").Trim()
                 ApplyGroupedPrintQuantity(rptFatora, savedPrintReadContext, Dt)
 
-                Dim amountFormatOverride = savedPrintReadContext.NumberFormats.GetOverride(SilaNumberKind.Amount)
+                Dim amountFormatOverride = savedPrintReadContext.NumberFormats.GetOverride(VelratoNumberKind.Amount)
                 If amountFormatOverride.HasValue Then
                     ' With an amount format override, the words follow that format, and
                     ' NumericStrings is passed in as the fallback formatter. The net total is
