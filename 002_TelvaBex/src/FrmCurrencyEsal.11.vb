@@ -28,7 +28,7 @@ Partial Public Class FrmCurrencyEsal
             TempFrmSearchTree_ma.SQLQuery = ""
             TempFrmSearchTree_ma.SQLConditional = UserKhazenaSearchCondition("AllowChangeEsalKhazena", "a")
         ElseIf FormType_Number = 19 Then
-            TempFrmSearchTree_ma.SubLedgerRole = SilaSubLedgerPickRole.Party
+            TempFrmSearchTree_ma.SubLedgerRole = VelratoSubLedgerPickRole.Party
             TempFrmSearchTree_ma.AllowParties = SilaPartyLinkService.Active()
         End If
 
@@ -194,7 +194,7 @@ Partial Public Class FrmCurrencyEsal
             TempFrmSearchTree_da.SQLQuery = ""
             TempFrmSearchTree_da.SQLConditional = UserKhazenaSearchCondition("AllowChangeEsalKhazena", "a")
         ElseIf FormType_Number = 20 Then
-            TempFrmSearchTree_da.SubLedgerRole = SilaSubLedgerPickRole.Party
+            TempFrmSearchTree_da.SubLedgerRole = VelratoSubLedgerPickRole.Party
             TempFrmSearchTree_da.AllowParties = SilaPartyLinkService.Active()
         End If
 

@@ -214,7 +214,7 @@ Partial Public Class FrmEsalHajez
             TempFrmSearchTree_da.SQLConditional = " WHERE a.TreeID NOT IN (SELECT TreeParentID FROM TblTree)"
         End If
         ' استلام من الخزينة: شجرة أو طرف — نبحر الشجرة مع الأطراف المرتبطة.
-        TempFrmSearchTree_da.SubLedgerRole = SilaSubLedgerPickRole.Party
+        TempFrmSearchTree_da.SubLedgerRole = VelratoSubLedgerPickRole.Party
         TempFrmSearchTree_da.SubLedgerTypeHint = "Customer"
         ' Parties are offered in the picker only while the sub-ledger link service reports active.
         TempFrmSearchTree_da.AllowParties = SilaPartyLinkService.Active()

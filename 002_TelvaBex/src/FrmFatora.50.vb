@@ -29,7 +29,7 @@ Partial Public Class FrmFatora
             Dim TreeNameOld As String
             Dim TreeNameNew As String
             TreeNameOld = TreeName.Text.Trim()
-            TempFrmSearchTree.SubLedgerRole = SilaSubLedgerPickRole.Party
+            TempFrmSearchTree.SubLedgerRole = VelratoSubLedgerPickRole.Party
             ' Sales types are 1, 3, 5, 15 and 17, and purchase types are 2, 4, 6, 13, 14, 16 and
             ' 18. Any other type leaves the hint the shared picker already holds.
             If FormType_Number = 1 Or FormType_Number = 3 Or FormType_Number = 5 Or FormType_Number = 17 Or FormType_Number = 15 Then

@@ -261,8 +261,8 @@ Partial Public Class FrmFatora
                 End If
             End If
 
-            Dim salesOperations = group.Operations.Where(Function(operation) operation.SalesUnit <> VelratoMarbleUnit.None).ToList()
-            Dim wageOperations = group.Operations.Where(Function(operation) operation.WageUnit <> VelratoMarbleUnit.None).ToList()
+            Dim salesOperations = group.Operations.Where(Function(operation) operation.SalesUnit <> SilaMarbleUnit.None).ToList()
+            Dim wageOperations = group.Operations.Where(Function(operation) operation.WageUnit <> SilaMarbleUnit.None).ToList()
             If salesOperations.Count > 0 OrElse wageOperations.Count > 0 Then
                 ' The version and disposal check is repeated here because the form may have
                 ' changed while this dialog was open.

@@ -343,7 +343,7 @@ Friend Shared Sub ConfigureSupplierSearch(ByVal search As FrmSearchTree)
     Else
         search.SQLConditional = " WHERE a.TreeID NOT IN (SELECT TreeParentID FROM TblTree)"
     End If
-    search.SubLedgerRole = SilaSubLedgerPickRole.Party
+    search.SubLedgerRole = VelratoSubLedgerPickRole.Party
     search.SubLedgerTypeHint = "Supplier"
 End Sub
 

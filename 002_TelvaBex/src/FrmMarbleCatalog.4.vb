@@ -155,7 +155,7 @@ Partial Public Class FrmMarbleCatalog
         Dim def As New VelratoMarbleServiceDefinition
         def.ServiceItemID = Lng(row("ServiceItemID"))
         def.ServiceName = Txt(row("ServiceName"))
-        def.SalesUnit = CType(CInt(Lng(row("SalesUnit"))), VelratoMarbleUnit)
+        def.SalesUnit = CType(CInt(Lng(row("SalesUnit"))), SilaMarbleUnit)
         def.SellingPrice = Dec(row("SellingPrice"))
         def.Enabled = CBool(row("Enabled"))
 
@@ -405,7 +405,7 @@ Partial Public Class FrmMarbleCatalog
         tariff.TechnicianName = technicianName
         tariff.WageKind = kind
         tariff.WageRate = rateValue
-        tariff.WageUnit = CType(wageUnit, VelratoMarbleUnit)
+        tariff.WageUnit = CType(wageUnit, SilaMarbleUnit)
         tariff.Enabled = CBool(row("Enabled"))
 
         Return New SaveJob With {

@@ -998,7 +998,7 @@ Public Class FrmProject
                     Convert.ToInt64(TelvaBexModule.TreeDr("TreeID_Customer"), Globalization.CultureInfo.InvariantCulture))
             End If
             searchTree.ChildOnly = False
-            searchTree.SubLedgerRole = SilaSubLedgerPickRole.Party
+            searchTree.SubLedgerRole = VelratoSubLedgerPickRole.Party
             searchTree.SubLedgerTypeHint = "Customer"
             searchTree.ShowDialog(Me)
             If searchTree.TreeID = 0 Then Exit Sub

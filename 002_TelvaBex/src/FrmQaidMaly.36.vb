@@ -73,7 +73,7 @@ Partial Public Class FrmQaidMaly
             frmFind.Text = title
             ' Only leaf accounts can be picked, meaning accounts that are not a parent in TblTree.
             frmFind.SQLConditional = " WHERE a.TreeID NOT IN (SELECT TreeParentID FROM TblTree)"
-            frmFind.SubLedgerRole = SilaSubLedgerPickRole.General
+            frmFind.SubLedgerRole = VelratoSubLedgerPickRole.General
             frmFind.ChildOnly = False
             frmFind.SelectedTreeCostID = line.TreeCostID
             If OBJ.ToDec(ProgDr("TreeType")) = 1 Then frmFind.GridView1.Columns.ColumnByName("colTreeType").GroupIndex = 0

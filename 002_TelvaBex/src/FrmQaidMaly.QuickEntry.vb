@@ -104,7 +104,7 @@ Partial Public Class FrmQaidMaly
             Using frm As New FrmSearchTree()
                 ' Only leaf accounts, meaning accounts that are no other account's parent.
                 frm.SQLConditional = " WHERE a.TreeID NOT IN (SELECT TreeParentID FROM TblTree)"
-                frm.SubLedgerRole = SilaSubLedgerPickRole.General
+                frm.SubLedgerRole = VelratoSubLedgerPickRole.General
                 If Not String.IsNullOrEmpty(_qaidQuickSearchSeed) Then
                     frm.InitialSearchText = _qaidQuickSearchSeed
                 End If
@@ -159,7 +159,7 @@ Partial Public Class FrmQaidMaly
             End If
 
             Using frm As New FrmSearchTree()
-                frm.SubLedgerRole = SilaSubLedgerPickRole.General
+                frm.SubLedgerRole = VelratoSubLedgerPickRole.General
                 frm.AllowParties = True
                 frm.PartyCardsOnly = True
                 frm.InitialSubLedgerControlID = line.PendingControlTreeID

@@ -331,7 +331,7 @@ Public Class FrmRfqCompare
         ' commas.
         Dim rootIds = String.Join(",", roots.Select(Function(id) id.ToString(CultureInfo.InvariantCulture)))
         Using frm As New FrmSearchTree
-            frm.SubLedgerRole = SilaSubLedgerPickRole.Party
+            frm.SubLedgerRole = VelratoSubLedgerPickRole.Party
             frm.SubLedgerTypeHint = "Supplier"
             frm.AllowParties = SilaPartyLinkService.Active()
             frm.Text = "اختيار مورد"

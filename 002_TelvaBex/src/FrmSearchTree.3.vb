@@ -58,7 +58,7 @@ Partial Public Class FrmSearchTree
     End Sub
     Public Property AccountGroupsOnly As Boolean
     Friend Property MoveSourceTreeID As Long
-    Public Property SubLedgerRole As SilaSubLedgerPickRole
+    Public Property SubLedgerRole As VelratoSubLedgerPickRole
     Public Property SubLedgerTypeHint As String
     Public Property AllowParties As Boolean
     Public Property FinancialAccountsOnly As Boolean
@@ -217,7 +217,7 @@ Partial Public Class FrmSearchTree
         _subLedgerOwnsRoots = False
         _subLedgerResolved = False
         _subLedgerScope = Nothing
-        SubLedgerRole = SilaSubLedgerPickRole.Auto
+        SubLedgerRole = VelratoSubLedgerPickRole.Auto
         SubLedgerTypeHint = ""
         AllowParties = False
         FinancialAccountsOnly = False

@@ -139,7 +139,7 @@ Partial Public Class FrmVelratoReligiousLibrary
             ' the time stays the same.
             Dim captions() As String = {"الفجر", "الشروق", If(snapshot.GregorianDate.DayOfWeek = DayOfWeek.Friday, "الجمعة", "الظهر"), "العصر", "المغرب", "العشاء"}
             For i As Integer = 0 To captions.Length - 1
-                Dim value As TimeSpan = snapshot.Times.GetValue(CType(i, VelratoReligiousPrayerName))
+                Dim value As TimeSpan = snapshot.Times.GetValue(CType(i, SilaReligiousPrayerName))
                 ' "h:mm" is a 12-hour clock with no AM/PM marker, so 13:05 shows as "1:05". The
                 ' invariant culture keeps the digits Latin regardless of the form's Arabic layout.
                 table.Rows.Add(captions(i), snapshot.GregorianDate.Date.Add(value).ToString("h:mm", System.Globalization.CultureInfo.InvariantCulture))

@@ -1,5 +1,5 @@
 Public Interface ISilaWebSeatTransport
-    ReadOnly Property Route As SilaWebSeatRoute
+    ReadOnly Property Route As VelratoWebSeatRoute
     ''' <summary>
     ''' userNo is Integer?, so Nothing can be passed in place of a user number.
     ''' </summary>

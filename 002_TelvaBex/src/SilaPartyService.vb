@@ -272,7 +272,7 @@ Public NotInheritable Class SilaPartyService
                                SilaPermissionEvaluator.Evaluate("accountcards.party.access",
                                    New VelratoPermissionContext With {.ResourceKey = "accountcards.party", .OwnerUserNo = owner}, False).ExecuteAllowed AndAlso
                                (SilaSubLedgerPickPolicy.CanPickType("BarCustomer") OrElse SilaSubLedgerPickPolicy.CanPickType("BarSupplier") OrElse
-                                SilaPartyLinkService.EligibleControls(cs, SilaSubLedgerPickRole.General, "", "").Count > 0) Then
+                                SilaPartyLinkService.EligibleControls(cs, VelratoSubLedgerPickRole.General, "", "").Count > 0) Then
                                 If record.PartyID <> 0 Then Return SilaPermissionEvaluator.CanExecuteLegacyField("ChEditHaraka", False)
                                 Return True
                             End If

@@ -31,7 +31,7 @@ Public NotInheritable Class SilaPartyCardRouting
             If Not SilaPermissionEvaluator.CanExecuteLegacyField("BarParty", True) Then
                 Return 0L
             End If
-            Dim pick = SilaPartyLinkService.EligibleControls(TelvaBexModule.OBJ.SQLconn.ConnectionString, SilaSubLedgerPickRole.General, "", "") _
+            Dim pick = SilaPartyLinkService.EligibleControls(TelvaBexModule.OBJ.SQLconn.ConnectionString, VelratoSubLedgerPickRole.General, "", "") _
                 .Where(Function(c) SilaSubLedgerControlService.PartyTypePermission(c.PartyType) = permission).ToList()
             ' Prefer the group under the requested parent. Otherwise use the first eligible group,
             ' and with none return 0.

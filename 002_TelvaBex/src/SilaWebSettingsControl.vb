@@ -361,7 +361,7 @@ Partial Public Class SilaWebSettingsControl
     ''' يعرض المقاعد، ولا يسمح بتعديل مربعات الاختيار إلا في مسار النقاط.
     ''' </summary>
     Private Sub ShowSeats(users As DataTable, overflow As Integer)
-        Dim route As SilaWebSeatRoute = SilaWebSeats.CurrentRoute()
+        Dim route As VelratoWebSeatRoute = SilaWebSeats.CurrentRoute()
         Dim points As Boolean = SilaWebSeats.IsPointsRoute(route)
         Dim summary As DataRow = repo.SeatSummary()
         ' Checkboxes are editable only on the points route. AI also needs a seat summary row.
@@ -371,9 +371,9 @@ Partial Public Class SilaWebSettingsControl
     End Sub
 
     ''' <summary>سطر لكل نوع مقعد: العدد ومن يشغله والمتاح.</summary>
-    Friend Shared Function SeatsLine(route As SilaWebSeatRoute, summary As DataRow, users As DataTable, overflow As Integer) As String
+    Friend Shared Function SeatsLine(route As VelratoWebSeatRoute, summary As DataRow, users As DataTable, overflow As Integer) As String
         ' With no route the seats label is empty.
-        If route = SilaWebSeatRoute.None Then Return ""
+        If route = VelratoWebSeatRoute.None Then Return ""
         If Not SilaWebSeats.IsPointsRoute(route) Then
             Return SilaWebSeats.RouteStopMessage() & ". تُضاف خدمات سيلا ويب وسيلا AI لهذه الشركة من مركز التفعيل."
         End If

@@ -72,16 +72,16 @@ Friend NotInheritable Class VelratoDocumentSecrecyGuard
         Return withheld
     End Function
 
-    Friend Shared Function UserNewlyDeniedKeys(loadedEffects As IDictionary(Of String, VelratoPermissionEffect), proposedEffects As IDictionary(Of String, VelratoPermissionEffect)) As List(Of String)
+    Friend Shared Function UserNewlyDeniedKeys(loadedEffects As IDictionary(Of String, SilaPermissionEffect), proposedEffects As IDictionary(Of String, SilaPermissionEffect)) As List(Of String)
         Dim denied As New List(Of String)()
         For Each key As String In Keys
-            Dim proposed As VelratoPermissionEffect = VelratoPermissionEffect.Inherit
-            Dim loaded As VelratoPermissionEffect = VelratoPermissionEffect.Inherit
+            Dim proposed As SilaPermissionEffect = SilaPermissionEffect.Inherit
+            Dim loaded As SilaPermissionEffect = SilaPermissionEffect.Inherit
             proposedEffects.TryGetValue(key, proposed)
             loadedEffects.TryGetValue(key, loaded)
             ' A key absent from either dictionary counts as Inherit. Only a change to Deny is
             ' reported: Allow to Deny is listed, but Deny to Deny is not.
-            If proposed = VelratoPermissionEffect.Deny AndAlso loaded <> VelratoPermissionEffect.Deny Then
+            If proposed = SilaPermissionEffect.Deny AndAlso loaded <> SilaPermissionEffect.Deny Then
                 denied.Add(key)
             End If
         Next

@@ -189,21 +189,21 @@ Public NotInheritable Class VelratoMarbleMath
         Return (lengthCm * lengthCount + widthCm * widthCount) * count / 100D
     End Function
 
-    Public Shared Function Quantity(unit As VelratoMarbleUnit, group As VelratoMarbleGroupDraft, edges As SilaMarbleEdges, Optional manual As Decimal? = Nothing) As Decimal
+    Public Shared Function Quantity(unit As SilaMarbleUnit, group As VelratoMarbleGroupDraft, edges As SilaMarbleEdges, Optional manual As Decimal? = Nothing) As Decimal
         If group Is Nothing Then Throw New ArgumentNullException(NameOf(group))
-        If Not [Enum].IsDefined(GetType(VelratoMarbleUnit), unit) Then Throw New ArgumentOutOfRangeException(NameOf(unit))
+        If Not [Enum].IsDefined(GetType(SilaMarbleUnit), unit) Then Throw New ArgumentOutOfRangeException(NameOf(unit))
         ' A manual quantity overrides the unit and skips its dimension checks.
         If manual.HasValue Then
             If manual.Value < 0D Then Throw New ArgumentOutOfRangeException(NameOf(manual))
             Return manual.Value
         End If
         Select Case unit
-            Case VelratoMarbleUnit.LinearMeter : Return EdgeLength(group.LengthCm, group.WidthCm, group.PieceCount, edges)
-            Case VelratoMarbleUnit.SquareMeter : Return Area(group.LengthCm, group.WidthCm, group.PieceCount)
-            Case VelratoMarbleUnit.Piece : Return group.PieceCount
+            Case SilaMarbleUnit.LinearMeter : Return EdgeLength(group.LengthCm, group.WidthCm, group.PieceCount, edges)
+            Case SilaMarbleUnit.SquareMeter : Return Area(group.LengthCm, group.WidthCm, group.PieceCount)
+            Case SilaMarbleUnit.Piece : Return group.PieceCount
             ' Operation is one whatever the piece count; Piece returns PieceCount without
             ' validation.
-            Case VelratoMarbleUnit.Operation : Return 1D
+            Case SilaMarbleUnit.Operation : Return 1D
             Case Else : Throw New ArgumentOutOfRangeException(NameOf(unit))
         End Select
     End Function
@@ -230,14 +230,14 @@ Public NotInheritable Class VelratoMarbleMath
         ' entered by hand. So must a fixed-rate wage on such a unit.
         If group.MaterialLineID.HasValue AndAlso group.LengthCm = 0D AndAlso group.WidthCm = 0D Then
             For Each operation In group.Operations
-                If (CInt(operation.SalesUnit) = CInt(VelratoMarbleUnit.LinearMeter) OrElse operation.SalesUnit = VelratoMarbleUnit.SquareMeter) AndAlso Not operation.ManualSalesQuantity.HasValue Then
+                If (CInt(operation.SalesUnit) = CInt(SilaMarbleUnit.LinearMeter) OrElse operation.SalesUnit = SilaMarbleUnit.SquareMeter) AndAlso Not operation.ManualSalesQuantity.HasValue Then
                     Throw New ArgumentException("أدخل كمية يدوية للمصنعية «" & operation.ServiceName & "»؛ لا يوجد مقاس.")
                 End If
-                If CInt(operation.WageKind) = CInt(SilaMarbleRateKind.Value) AndAlso operation.WageRate > 0D AndAlso (CInt(operation.WageUnit) = CInt(VelratoMarbleUnit.LinearMeter) OrElse operation.WageUnit = VelratoMarbleUnit.SquareMeter) AndAlso Not operation.ManualWageQuantity.HasValue Then
+                If CInt(operation.WageKind) = CInt(SilaMarbleRateKind.Value) AndAlso operation.WageRate > 0D AndAlso (CInt(operation.WageUnit) = CInt(SilaMarbleUnit.LinearMeter) OrElse operation.WageUnit = SilaMarbleUnit.SquareMeter) AndAlso Not operation.ManualWageQuantity.HasValue Then
                     Throw New ArgumentException("أدخل كمية أجر يدوية للمصنعية «" & operation.ServiceName & "»؛ لا يوجد مقاس.")
                 End If
             Next
-        ElseIf group.MaterialLineID.HasValue OrElse group.Operations.Any(Function(operation) Not operation.ManualSalesQuantity.HasValue AndAlso (CInt(operation.SalesUnit) = CInt(VelratoMarbleUnit.LinearMeter) OrElse operation.SalesUnit = VelratoMarbleUnit.SquareMeter) OrElse (CInt(operation.WageKind) = CInt(SilaMarbleRateKind.Value) AndAlso operation.WageRate > 0D AndAlso Not operation.ManualWageQuantity.HasValue AndAlso (CInt(operation.WageUnit) = CInt(VelratoMarbleUnit.LinearMeter) OrElse operation.WageUnit = VelratoMarbleUnit.SquareMeter))) Then
+        ElseIf group.MaterialLineID.HasValue OrElse group.Operations.Any(Function(operation) Not operation.ManualSalesQuantity.HasValue AndAlso (CInt(operation.SalesUnit) = CInt(SilaMarbleUnit.LinearMeter) OrElse operation.SalesUnit = SilaMarbleUnit.SquareMeter) OrElse (CInt(operation.WageKind) = CInt(SilaMarbleRateKind.Value) AndAlso operation.WageRate > 0D AndAlso Not operation.ManualWageQuantity.HasValue AndAlso (CInt(operation.WageUnit) = CInt(SilaMarbleUnit.LinearMeter) OrElse operation.WageUnit = SilaMarbleUnit.SquareMeter))) Then
             ValidateDimensions(group.LengthCm, group.WidthCm, group.PieceCount)
         End If
     End Sub
@@ -260,12 +260,12 @@ Public NotInheritable Class VelratoMarbleMath
         Return rate.ToString("0.####", CultureInfo.CurrentCulture) & If(kind = SilaMarbleRateKind.Percent, "%", "")
     End Function
 
-    Public Shared Function UnitName(unit As VelratoMarbleUnit) As String
+    Public Shared Function UnitName(unit As SilaMarbleUnit) As String
         Select Case unit
-            Case VelratoMarbleUnit.LinearMeter : Return "متر طولي"
-            Case VelratoMarbleUnit.SquareMeter : Return "م²"
-            Case VelratoMarbleUnit.Piece : Return "قطعة"
-            Case VelratoMarbleUnit.Operation : Return "عملية"
+            Case SilaMarbleUnit.LinearMeter : Return "متر طولي"
+            Case SilaMarbleUnit.SquareMeter : Return "م²"
+            Case SilaMarbleUnit.Piece : Return "قطعة"
+            Case SilaMarbleUnit.Operation : Return "عملية"
             Case Else : Throw New ArgumentOutOfRangeException(NameOf(unit))
         End Select
     End Function

@@ -71,7 +71,7 @@ Public NotInheritable Class VelratoMarbleCutWageDraft
     ''' <summary>
     ''' The cutting wage defaults to square meters, while operations default to linear meters.
     ''' </summary>
-    Public Property WageUnit As VelratoMarbleUnit = VelratoMarbleUnit.SquareMeter
+    Public Property WageUnit As SilaMarbleUnit = SilaMarbleUnit.SquareMeter
     Public Property Edges As SilaMarbleEdges = SilaMarbleEdges.None
     Public Property ManualQuantity As Decimal?
     Public Property IsManualCut As Boolean
@@ -84,7 +84,7 @@ Public NotInheritable Class VelratoMarbleCutWageOption
     Public Property TechnicianName As String = ""
     Public Property WageKind As SilaMarbleRateKind = SilaMarbleRateKind.Value
     Public Property WageRate As Decimal
-    Public Property WageUnit As VelratoMarbleUnit = VelratoMarbleUnit.SquareMeter
+    Public Property WageUnit As SilaMarbleUnit = SilaMarbleUnit.SquareMeter
     Public Property DefaultEdges As SilaMarbleEdges = SilaMarbleEdges.None
 End Class
 
@@ -98,7 +98,7 @@ Public NotInheritable Class VelratoMarbleOperationDraft
     Public Property InvoiceLineID As Long
     Public Property ServiceItemID As Long
     Public Property ServiceName As String = ""
-    Public Property SalesUnit As VelratoMarbleUnit = VelratoMarbleUnit.LinearMeter
+    Public Property SalesUnit As SilaMarbleUnit = SilaMarbleUnit.LinearMeter
     Public Property Edges As SilaMarbleEdges = SilaMarbleEdges.None
     Public Property ManualSalesQuantity As Decimal?
     Public Property SellingPrice As Decimal
@@ -108,7 +108,7 @@ Public NotInheritable Class VelratoMarbleOperationDraft
     ''' The sales unit and wage unit are separate, so an operation can be sold in one unit and
     ''' paid in another.
     ''' </summary>
-    Public Property WageUnit As VelratoMarbleUnit = VelratoMarbleUnit.LinearMeter
+    Public Property WageUnit As SilaMarbleUnit = SilaMarbleUnit.LinearMeter
     Public Property WageKind As SilaMarbleRateKind = SilaMarbleRateKind.Value
     Public Property WageRate As Decimal
     ''' <summary>
@@ -126,7 +126,7 @@ End Class
 Public NotInheritable Class VelratoMarbleServiceDefinition
     Public Property ServiceItemID As Long
     Public Property ServiceName As String = ""
-    Public Property SalesUnit As VelratoMarbleUnit = VelratoMarbleUnit.LinearMeter
+    Public Property SalesUnit As SilaMarbleUnit = SilaMarbleUnit.LinearMeter
     Public Property SellingPrice As Decimal
     Public Property Enabled As Boolean = True
     ''' <summary>Catalog grouping label ("نوع الخدمة").</summary>
@@ -148,7 +148,7 @@ Public NotInheritable Class VelratoMarbleTechnicianRate
     Public Property ServiceItemID As Long
     Public Property TechnicianTreeID As Long
     Public Property TechnicianName As String = ""
-    Public Property WageUnit As VelratoMarbleUnit = VelratoMarbleUnit.LinearMeter
+    Public Property WageUnit As SilaMarbleUnit = SilaMarbleUnit.LinearMeter
     Public Property WageKind As SilaMarbleRateKind = SilaMarbleRateKind.Value
     Public Property WageRate As Decimal
     Public Property Enabled As Boolean = True

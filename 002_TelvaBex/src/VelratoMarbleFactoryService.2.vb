@@ -279,9 +279,9 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
     ''' A missing or NULL column falls back to SquareMeter, so rows read without the unit schema
     ''' still give a unit.
     ''' </summary>
-    Private Shared Function UnitColumn(row As DataRow, column As String) As VelratoMarbleUnit
-        If Not row.Table.Columns.Contains(column) OrElse row.IsNull(column) Then Return VelratoMarbleUnit.SquareMeter
-        Return CType(Convert.ToInt32(N(row, column)), VelratoMarbleUnit)
+    Private Shared Function UnitColumn(row As DataRow, column As String) As SilaMarbleUnit
+        If Not row.Table.Columns.Contains(column) OrElse row.IsNull(column) Then Return SilaMarbleUnit.SquareMeter
+        Return CType(Convert.ToInt32(N(row, column)), SilaMarbleUnit)
     End Function
 
     Private Shared Function EdgesColumn(row As DataRow, column As String) As SilaMarbleEdges

@@ -90,7 +90,7 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
                 Dim savedService As New VelratoMarbleServiceDefinition With {
                     .ServiceItemID = definition.ServiceItemID,
                     .ServiceName = T(row, "ServiceName"),
-                    .SalesUnit = CType(Convert.ToInt32(N(row, "SalesUnit")), VelratoMarbleUnit),
+                    .SalesUnit = CType(Convert.ToInt32(N(row, "SalesUnit")), SilaMarbleUnit),
                     .SellingPrice = N(row, "SellingPrice"),
                     .Enabled = B(row, "Enabled"),
                     .Category = If(cutWageReady AndAlso Not row.IsNull("Category"), T(row, "Category"), "")}
@@ -298,7 +298,7 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
                                                    .ServiceItemID = toServiceItemID,
                                                    .TechnicianTreeID = L(row, "TechnicianTreeID"),
                                                    .TechnicianName = T(row, "TechnicianName"),
-                                                   .WageUnit = CType(Convert.ToInt32(N(row, "WageUnit")), VelratoMarbleUnit),
+                                                   .WageUnit = CType(Convert.ToInt32(N(row, "WageUnit")), SilaMarbleUnit),
                                                    .WageKind = CType(Convert.ToInt32(N(row, "WageKind")), SilaMarbleRateKind),
                                                    .WageRate = N(row, "WageRate"),
                                                    .Enabled = B(row, "Enabled")})
@@ -352,18 +352,18 @@ Partial Public NotInheritable Class VelratoMarbleFactoryService
     End Function
 
     ''' <summary>تخمين وحدة البيع من اسم وحدة الخدمة الافتراضية (قاعدة تمهيدية لطريقة التكويد الذكية).</summary>
-    Public Shared Function GuessSalesUnit(unitName As String) As VelratoMarbleUnit
+    Public Shared Function GuessSalesUnit(unitName As String) As SilaMarbleUnit
         ' Nothing counts as empty. Removing the tatweel lets stretched Arabic spellings match.
         ' Lowercasing covers the Latin forms.
         Dim x As String = (If(unitName, "")).Trim().ToLowerInvariant().Replace("ـ", "")
-        If x.Length = 0 Then Return VelratoMarbleUnit.LinearMeter
+        If x.Length = 0 Then Return SilaMarbleUnit.LinearMeter
         ' The first match wins in the order square meter, operation, piece. E.g. "م2/قطعة" gives
         ' SquareMeter.
-        If x.Contains("م²") OrElse x.Contains("م2") OrElse x.Contains("مربع") OrElse x.Contains("m2") OrElse x.Contains("m²") OrElse x.Contains("sqm") Then Return VelratoMarbleUnit.SquareMeter
-        If x.Contains("عملية") OrElse x.Contains("عمليه") OrElse x.Contains("operation") Then Return VelratoMarbleUnit.Operation
-        If x.Contains("قطعة") OrElse x.Contains("قطعه") OrElse x.Contains("حبة") OrElse x.Contains("piece") OrElse x.Contains("pcs") Then Return VelratoMarbleUnit.Piece
+        If x.Contains("م²") OrElse x.Contains("م2") OrElse x.Contains("مربع") OrElse x.Contains("m2") OrElse x.Contains("m²") OrElse x.Contains("sqm") Then Return SilaMarbleUnit.SquareMeter
+        If x.Contains("عملية") OrElse x.Contains("عمليه") OrElse x.Contains("operation") Then Return SilaMarbleUnit.Operation
+        If x.Contains("قطعة") OrElse x.Contains("قطعه") OrElse x.Contains("حبة") OrElse x.Contains("piece") OrElse x.Contains("pcs") Then Return SilaMarbleUnit.Piece
         ' Any unrecognised name, like an empty one, falls back to LinearMeter.
-        Return VelratoMarbleUnit.LinearMeter
+        Return SilaMarbleUnit.LinearMeter
     End Function
 
 End Class

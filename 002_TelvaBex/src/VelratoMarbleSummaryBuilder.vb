@@ -83,7 +83,7 @@ Public NotInheritable Class VelratoMarbleSummaryBuilder
                             ' Centimetres to square metres: 300 × 60 cm × 2 pieces / 10000 = 3.6
                             ' m².
                             itemArea(group) += lengthCm * widthCm * pieces / 10000D
-                        ElseIf Not isService AndAlso String.Equals(Text(line, "UnitName"), VelratoMarbleMath.UnitName(VelratoMarbleUnit.SquareMeter), StringComparison.Ordinal) Then
+                        ElseIf Not isService AndAlso String.Equals(Text(line, "UnitName"), VelratoMarbleMath.UnitName(SilaMarbleUnit.SquareMeter), StringComparison.Ordinal) Then
                             itemArea(group) += Number(line, "Quantity")
                         End If
                     End If

@@ -297,7 +297,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
             ' instance guid therefore drops the key.
             If record IsNot Nothing AndAlso record.Fields("eligible") = "1" AndAlso
                VelratoPermissionPriorPolicy.EffectWitness(
-                    stamp.CompanyInstance, stamp.UserInstance, key, VelratoPermissionEffect.Allow,
+                    stamp.CompanyInstance, stamp.UserInstance, key, SilaPermissionEffect.Allow,
                     DirectCast(row("UpdatedAt"), DateTime), Convert.ToInt64(row("UpdatedBy"), Globalization.CultureInfo.InvariantCulture)) = record.Fields("witness") Then
                 ' The catalog's spelling of the key is stored, not the lowercased row value.
                 facts.EligibleExactAllowKeys.Add(definition.PermissionKey)

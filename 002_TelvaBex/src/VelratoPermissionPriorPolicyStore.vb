@@ -14,7 +14,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
         ByVal transaction As SqlTransaction,
         ByVal expected As SilaPermissionUserEditStamp,
         ByVal roleNumbers As IEnumerable(Of Long),
-        ByVal requestedEffects As IDictionary(Of String, VelratoPermissionEffect),
+        ByVal requestedEffects As IDictionary(Of String, SilaPermissionEffect),
         ByVal reviewedKeys As IEnumerable(Of String),
         ByVal actorUserNo As Long,
         ByVal validatedProfile As SilaPermissionUserWriteContext)
@@ -105,9 +105,9 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                 ' treated as unmanaged.
                 If permission Is Nothing OrElse Not String.Equals(permission.PermissionKey, exactKey, StringComparison.OrdinalIgnoreCase) Then
                     Throw Invalid("UNMANAGED_PERMISSION")
-                ElseIf item.Value <> VelratoPermissionEffect.Inherit AndAlso
-                       item.Value <> VelratoPermissionEffect.Allow AndAlso
-                       item.Value <> VelratoPermissionEffect.Deny Then
+                ElseIf item.Value <> SilaPermissionEffect.Inherit AndAlso
+                       item.Value <> SilaPermissionEffect.Allow AndAlso
+                       item.Value <> SilaPermissionEffect.Deny Then
                     Throw Invalid("EFFECT")
                 End If
 
@@ -120,8 +120,8 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                 If rows.Count > 1 Then Throw Invalid("DUPLICATE_USER_OVERRIDE")
                 ' A missing override row means the effect is Inherit.
                 Dim currentEffect = If(rows.Count = 0,
-                                       VelratoPermissionEffect.Inherit,
-                                       CType(Convert.ToInt32(rows(0)("Effect"), CultureInfo.InvariantCulture), VelratoPermissionEffect))
+                                       SilaPermissionEffect.Inherit,
+                                       CType(Convert.ToInt32(rows(0)("Effect"), CultureInfo.InvariantCulture), SilaPermissionEffect))
                 Dim keyReviewed = reviewed.Contains(key)
                 ' An unchanged effect that was not reviewed is skipped silently, and a changed
                 ' effect that was not reviewed throws. A reviewed key is rewritten, recorded and
@@ -132,7 +132,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                     Continue For
                 ElseIf Not keyReviewed Then
                     Throw Invalid("EXACT_KEY_INTENT_REQUIRED")
-                ElseIf item.Value = VelratoPermissionEffect.Inherit Then
+                ElseIf item.Value = SilaPermissionEffect.Inherit Then
                     Using command = New SqlCommand("DELETE dbo.TblUserPermissionOverride WHERE UserNo=@user AND PermissionKey=@key", connection, transaction)
                         command.Parameters.Add("@user", SqlDbType.BigInt).Value = expected.UserNo
                         command.Parameters.Add("@key", SqlDbType.NVarChar, 180).Value = key
@@ -157,7 +157,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                 ' database's own UpdatedAt and UpdatedBy.
                 Dim updatedAt = DateTime.UtcNow
                 Dim updatedBy = actorUserNo
-                If item.Value <> VelratoPermissionEffect.Inherit Then
+                If item.Value <> SilaPermissionEffect.Inherit Then
                     Using command = New SqlCommand("SELECT Effect,UpdatedAt,UpdatedBy FROM dbo.TblUserPermissionOverride WHERE UserNo=@user AND PermissionKey=@key", connection, transaction)
                         command.Parameters.Add("@user", SqlDbType.BigInt).Value = expected.UserNo
                         command.Parameters.Add("@key", SqlDbType.NVarChar, 180).Value = key
@@ -166,7 +166,7 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                             ' and UpdatedBy, or the witness below would describe a state the table
                             ' does not hold.
                             If Not audit.Read() OrElse CType(Convert.ToInt32(audit(0), CultureInfo.InvariantCulture),
-                                                             VelratoPermissionEffect) <> item.Value OrElse audit.IsDBNull(1) OrElse audit.IsDBNull(2) Then
+                                                             SilaPermissionEffect) <> item.Value OrElse audit.IsDBNull(1) OrElse audit.IsDBNull(2) Then
                                 Throw Invalid("EFFECT_WRITE_NOT_VERIFIED")
                             End If
                             updatedAt = audit.GetDateTime(1)
@@ -182,8 +182,8 @@ Partial Friend NotInheritable Class VelratoPermissionPriorPolicyStore
                 WriteCurrentRecord(connection, transaction, 2, expected.UserNo, VelratoPermissionPriorPolicy.CreateRecord(
                     "UK", 2, expected.UserNo, previousRevision + 1,
                     Fields("u", userText, "c", companyText, "key", key,
-                        "eligible", Bit(item.Value = VelratoPermissionEffect.Allow),
-                        "origin", If(item.Value = VelratoPermissionEffect.Allow, "Reviewed", "Withdrawn"),
+                        "eligible", Bit(item.Value = SilaPermissionEffect.Allow),
+                        "origin", If(item.Value = SilaPermissionEffect.Allow, "Reviewed", "Withdrawn"),
                         "witness", VelratoPermissionPriorPolicy.EffectWitness(
                             expected.CompanyInstance, expected.UserInstance, key, item.Value, updatedAt, updatedBy))),
                     previousRevision)

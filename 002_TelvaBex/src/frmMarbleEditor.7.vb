@@ -207,8 +207,8 @@ Partial Public Class FrmMarbleEditor
             Dim unit As Integer = Convert.ToInt32(e.Value)
             ' Undefined unit values are ignored. A real unit change drops the manual wage
             ' quantity.
-            If System.Enum.IsDefined(GetType(VelratoMarbleUnit), unit) AndAlso unit <> operation.WageUnit Then
-                operation.WageUnit = CType(unit, VelratoMarbleUnit)
+            If System.Enum.IsDefined(GetType(SilaMarbleUnit), unit) AndAlso unit <> operation.WageUnit Then
+                operation.WageUnit = CType(unit, SilaMarbleUnit)
                 operation.ManualWageQuantity = Nothing
             End If
         End If
@@ -336,7 +336,7 @@ Partial Public Class FrmMarbleEditor
             If e.Column Is colTechnicianName Then
                 e.DisplayText = If(operation.TechnicianTreeID > 0, operation.TechnicianName & If(IsDisabledSavedTechnician(operation), DisabledSuffix, ""), String.Empty)
             ElseIf e.Value IsNot Nothing AndAlso e.Value IsNot DBNull.Value AndAlso operation.ManualSalesQuantity.HasValue Then
-                e.DisplayText = VelratoMarbleMath.UnitName(CType(e.Value, VelratoMarbleUnit)) & " · يدوي"
+                e.DisplayText = VelratoMarbleMath.UnitName(CType(e.Value, SilaMarbleUnit)) & " · يدوي"
             End If
         End If
     End Sub
