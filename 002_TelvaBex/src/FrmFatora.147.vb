@@ -16,7 +16,7 @@ Partial Public Class FrmFatora
         ' These are read before any Task.Run, so the background lambdas use only these locals.
         Dim connString = OBJ.SQLconn.ConnectionString
         Dim branchScopeCondition = SilaBranchScope.BookCondition("BranchID")
-        Dim currentBillingPolicy = SilaOrderBillingPolicy.FromFulfilled
+        Dim currentBillingPolicy = VelratoOrderBillingPolicy.FromFulfilled
         Dim sourceDocType As Integer
         Dim currentLinkStopStockAccounting As Boolean
         Dim targetDocType As Integer
@@ -38,7 +38,7 @@ Partial Public Class FrmFatora
         If Not SilaOrderWorkflowChain.IsOrderType(sourceDocType) Then Return False
 
         Dim basis = SilaOrderBillBasis.Auto
-        If currentBillingPolicy = SilaOrderBillingPolicy.Both Then
+        If currentBillingPolicy = VelratoOrderBillingPolicy.Both Then
             Using picker As New FrmMessageList()
                 picker.Text = "إنشاء فاتورة"
                 picker.lbl_text.Text = "على أي أساس تُنشأ الفاتورة؟"
@@ -189,7 +189,7 @@ Partial Public Class FrmFatora
         _orderWfVarianceReason = ""
         ' الفرق خارج التفاوت لا يُلغي الاعتماد بصمت: يُعرض للمعتمد ليقبله بسبب، أو يُعلَّق المستند، أو يُلغى الاعتماد.
         If Not OrderWfActive() OrElse OrderWfDocument <= 0 OrElse
-           _orderWfSnapshot.Role <> SilaOrderStripRole.Target Then Return OrderWfApproveGate.Proceed
+           _orderWfSnapshot.Role <> VelratoOrderStripRole.Target Then Return OrderWfApproveGate.Proceed
         Dim connString = OBJ.SQLconn.ConnectionString
         Dim sheetName = OrderWfSheet
         Dim documentId = OrderWfDocument

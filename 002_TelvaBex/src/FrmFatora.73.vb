@@ -68,7 +68,7 @@ Partial Public Class FrmFatora
         Dim ss = _orderWfSnapshot
         Dim showColumns = ss IsNot Nothing AndAlso ss.Active AndAlso ss.Exists AndAlso
                    ss.Role = VelratoOrderStripRole.Order AndAlso
-                   (ss.OrderState = VelratoOrderState.Confirmed OrElse ss.OrderState = VelratoOrderState.Closed)
+                   (ss.OrderState = SilaOrderState.Confirmed OrElse ss.OrderState = SilaOrderState.Closed)
         GridView1.BeginUpdate()
         Try
             If showColumns Then
@@ -308,8 +308,8 @@ Partial Public Class FrmFatora
                 ShowBadge(OrderWfBillBadge, "الفوترة: " & VelratoOrderWorkflowScreenService.StateCaption(snapshot.BillState, True), ProgressColor(snapshot.BillState))
                 ShowBadge(OrderWfStateBadge, "الأمر: " & VelratoOrderWorkflowScreenService.OrderStateCaption(snapshot.OrderState), OrderStateColor(snapshot.OrderState))
 
-                Dim isDraft = snapshot.OrderState = VelratoOrderState.Draft
-                Dim isConfirmed = snapshot.OrderState = VelratoOrderState.Confirmed
+                Dim isDraft = snapshot.OrderState = SilaOrderState.Draft
+                Dim isConfirmed = snapshot.OrderState = SilaOrderState.Confirmed
 
                 If isDraft AndAlso OrderWfCan("confirm") Then
                     BtnOrderWfConfirm.Visible = True
@@ -350,15 +350,15 @@ Partial Public Class FrmFatora
                 SetListButton(BtnOrderWfBillList, "الفواتير", snapshot.BillDocuments.Count)
 
                 BtnOrderWfClose.Visible = isConfirmed AndAlso OrderWfCan("close")
-                BtnOrderWfReopen.Visible = snapshot.OrderState = VelratoOrderState.Closed AndAlso OrderWfCan("reopen")
+                BtnOrderWfReopen.Visible = snapshot.OrderState = SilaOrderState.Closed AndAlso OrderWfCan("reopen")
 
             Case VelratoOrderStripRole.Predecessor
                 ShowBadge(OrderWfFulfilBadge, "الأوامر: " & VelratoOrderWorkflowScreenService.StateCaption(snapshot.FulfilState, False), ProgressColor(snapshot.FulfilState))
                 ' A predecessor shows only open or closed. Every non-closed state uses the
                 ' Confirmed colour.
-                ShowBadge(OrderWfStateBadge, If(snapshot.OrderState = VelratoOrderState.Closed, "الطلب: مغلق", "الطلب: مفتوح"), OrderStateColor(If(snapshot.OrderState = VelratoOrderState.Closed, VelratoOrderState.Closed, VelratoOrderState.Confirmed)))
+                ShowBadge(OrderWfStateBadge, If(snapshot.OrderState = SilaOrderState.Closed, "الطلب: مغلق", "الطلب: مفتوح"), OrderStateColor(If(snapshot.OrderState = SilaOrderState.Closed, SilaOrderState.Closed, SilaOrderState.Confirmed)))
                 Dim orderType = VelratoOrderWorkflowChain.OrderTypeFor(snapshot.BookType)
-                Dim isOpenForAction = snapshot.OrderState <> VelratoOrderState.Closed AndAlso snapshot.OrderState <> VelratoOrderState.Cancelled
+                Dim isOpenForAction = snapshot.OrderState <> SilaOrderState.Closed AndAlso snapshot.OrderState <> SilaOrderState.Cancelled
                 ' طلب الشراء يُعتمد نهائيًا قبل قبول العروض؛ وإلا تُحفظ الأوامر من الأصل المؤقت فلا يظهر كمصدر قانوني.
                 BtnOrderWfCreateOrder.Text = If(isPurchase, "إنشاء أمر شراء", "إنشاء أمر بيع")
                 BtnOrderWfCreateOrder.AccessibleName = BtnOrderWfCreateOrder.Text
@@ -425,24 +425,24 @@ Partial Public Class FrmFatora
         badge.Visible = True
     End Sub
 
-    Private Shared Function ProgressColor(state As VelratoOrderProgressState) As Color
+    Private Shared Function ProgressColor(state As SilaOrderProgressState) As Color
         Select Case state
-            Case VelratoOrderProgressState.Partial
+            Case SilaOrderProgressState.Partial
                 Return VelratoWorkspaceThemeHelper.WarningColor
-            Case VelratoOrderProgressState.Complete
+            Case SilaOrderProgressState.Complete
                 Return VelratoWorkspaceThemeHelper.SuccessColor
         End Select
         ' States other than Partial and Complete get the neutral badge background.
         Return Color.Empty
     End Function
 
-    Private Shared Function OrderStateColor(state As VelratoOrderState) As Color
+    Private Shared Function OrderStateColor(state As SilaOrderState) As Color
         Select Case state
-            Case VelratoOrderState.Confirmed
+            Case SilaOrderState.Confirmed
                 Return VelratoWorkspaceThemeHelper.PrimaryColor
-            Case VelratoOrderState.Closed
+            Case SilaOrderState.Closed
                 Return VelratoWorkspaceThemeHelper.SuccessColor
-            Case VelratoOrderState.Cancelled
+            Case SilaOrderState.Cancelled
                 Return VelratoWorkspaceThemeHelper.DangerColor
         End Select
         Return Color.Empty

@@ -263,7 +263,7 @@ Partial Public Class FrmFatora
         ' later approval.
         Dim reason As String = _orderWfVarianceReason
         _orderWfVarianceReason = String.Empty
-        If OrderWfActive() AndAlso OrderWfDocument > 0 AndAlso _orderWfSnapshot.Role = SilaOrderStripRole.Target Then
+        If OrderWfActive() AndAlso OrderWfDocument > 0 AndAlso _orderWfSnapshot.Role = VelratoOrderStripRole.Target Then
             QueueOrderWorkflowSync(reason)
         End If
     End Sub
@@ -275,7 +275,7 @@ Partial Public Class FrmFatora
     ''' </summary>
     Private Function OrderWorkflowAllowsSuspend() As Boolean
         ' With no active workflow, or on a target-side document, suspension is always allowed.
-        If Not OrderWfActive() OrElse _orderWfSnapshot.Role = SilaOrderStripRole.Target Then Return True
+        If Not OrderWfActive() OrElse _orderWfSnapshot.Role = VelratoOrderStripRole.Target Then Return True
         ' Only fulfil, bill and order documents block suspension. Produce and source documents do
         ' not count.
         If _orderWfSnapshot.FulfilDocuments.Count + _orderWfSnapshot.BillDocuments.Count + _orderWfSnapshot.OrderDocuments.Count = 0 Then Return True

@@ -389,18 +389,18 @@ Partial Public Class FrmMain
                     fulfilAllowed = False
                 End Try
                 If OrderWorkflowQueueDenied(fulfilAllowed) Then
-                    OpenOrderQueueScreen(VelratoOrderQueueMode.Fulfil)
+                    OpenOrderQueueScreen(SilaOrderQueueMode.Fulfil)
                 End If
             Case "BarOrderQueueBillShra", "BarOrderQueueBillPay"
                 ' The purchase bill queue checks with 18 and the sales bill queue with 17. Both
                 ' open the same Bill mode.
                 If OrderWorkflowQueueDenied(OrderQueueBillAllowed(If(String.Equals(itemName, "BarOrderQueueBillShra", StringComparison.Ordinal), 18, 17))) Then
-                    OpenOrderQueueScreen(VelratoOrderQueueMode.Bill)
+                    OpenOrderQueueScreen(SilaOrderQueueMode.Bill)
                 End If
             Case "BarOrderQueueProduce"
                 ' The produce queue also needs the work-order switch to be active.
                 If OrderWorkflowQueueDenied(WorkOrdersSwitchActive() AndAlso OrderQueueProduceAllowed()) Then
-                    OpenOrderQueueScreen(VelratoOrderQueueMode.Produce)
+                    OpenOrderQueueScreen(SilaOrderQueueMode.Produce)
                 End If
             Case "BarPurchaseAnalysis"
                 OpenOrderAnalytics(Of FrmPurchaseAnalysis)("BarPurchaseAnalysis")
@@ -491,7 +491,7 @@ Partial Public Class FrmMain
     ''' One screen per queue mode: an open screen of the same mode is
     ''' brought to the front instead of opening another.
     ''' </summary>
-    Private Sub OpenOrderQueueScreen(mode As VelratoOrderQueueMode)
+    Private Sub OpenOrderQueueScreen(mode As SilaOrderQueueMode)
         ' Screens of different modes can be open together. Only a screen of the same mode is
         ' reused.
         For Each current As Form In My.Application.OpenForms

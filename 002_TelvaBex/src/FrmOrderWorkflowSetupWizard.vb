@@ -61,8 +61,8 @@ Partial Public Class FrmOrderWorkflowSetupWizard
         ' The indexes follow the item order in the designer: 0 FromFulfilled, 1 FromOrdered, 2
         ' Both. Any other policy falls back to 0, and reordering the radio items breaks this
         ' mapping and the one in CopyStepOneToPlan.
-        PolicyRadio.SelectedIndex = If(_plan.BillingPolicy = SilaOrderBillingPolicy.FromOrdered, 1,
-                                    If(_plan.BillingPolicy = SilaOrderBillingPolicy.Both, 2, 0))
+        PolicyRadio.SelectedIndex = If(_plan.BillingPolicy = VelratoOrderBillingPolicy.FromOrdered, 1,
+                                    If(_plan.BillingPolicy = VelratoOrderBillingPolicy.Both, 2, 0))
         VarianceEdit.EditValue = _plan.VarianceTolerancePercent
         LimitEdit.EditValue = _plan.ApprovalLimit
         AutoPermitCheck.Checked = _plan.AutoPermit
@@ -201,9 +201,9 @@ Partial Public Class FrmOrderWorkflowSetupWizard
         ' neither side opens as sales only.
         _plan.Purchases = (ScopeRadio.SelectedIndex <> 2)
         _plan.Sales = (ScopeRadio.SelectedIndex <> 1)
-        _plan.BillingPolicy = If(PolicyRadio.SelectedIndex = 1, SilaOrderBillingPolicy.FromOrdered,
-                               If(PolicyRadio.SelectedIndex = 2, SilaOrderBillingPolicy.Both,
-                                  SilaOrderBillingPolicy.FromFulfilled))
+        _plan.BillingPolicy = If(PolicyRadio.SelectedIndex = 1, VelratoOrderBillingPolicy.FromOrdered,
+                               If(PolicyRadio.SelectedIndex = 2, VelratoOrderBillingPolicy.Both,
+                                  VelratoOrderBillingPolicy.FromFulfilled))
         _plan.VarianceTolerancePercent = CDec(OBJ.ToDec(VarianceEdit.EditValue, Nothing))
         _plan.ApprovalLimit = CDec(OBJ.ToDec(LimitEdit.EditValue, Nothing))
         _plan.AutoPermit = AutoPermitCheck.Checked

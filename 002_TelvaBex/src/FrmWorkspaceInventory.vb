@@ -109,7 +109,7 @@ Public Class FrmWorkspaceInventory
         ' The provider and module definition are created once. Hiding the tab later keeps them, so
         ' showing it again reuses the same provider.
         If visible AndAlso _ordersProvider Is Nothing Then
-            _ordersProvider = New SilaOrderWorkflowDashboardProvider(VelratoOrderWorkflowDashboardMode.Inventory)
+            _ordersProvider = New SilaOrderWorkflowDashboardProvider(SilaOrderWorkflowDashboardMode.Inventory)
             _ordersModule = New VelratoWorkspaceModuleDefinition() With {
                 .Key = If(ModuleDefinition Is Nothing, "Inventory", ModuleDefinition.Key) & ".Orders",
                 .Caption = "أوامر الانتظار",

@@ -253,7 +253,7 @@ Public NotInheritable Class SilaDocumentLinkService
                             ' Under FromFulfilled, only posted fulfilled quantity that is not yet
                             ' billed may be billed. This cannot be overridden. For example, 8
                             ' posted and 5 billed leave room for 3.
-                            If policy = SilaOrderBillingPolicy.FromFulfilled Then
+                            If policy = VelratoOrderBillingPolicy.FromFulfilled Then
                                 Dim room = Math.Max(0D, source.FulfilledPosted - source.BilledAll)
                                 If addHere > room Then
                                     result.Problems.Add("لا تُفوتر كمية أكبر من المستلَم/المسلَّم غير المفوتر (" & Format3(room) & "): " & lineLabel)

@@ -31,15 +31,15 @@ Public NotInheritable Class SilaOrderFulfilmentService
     End Function
 
     ''' <summary>يُبسّط أساس طلب الإنجاز حسب متغيّر السياسة.</summary>
-    Friend Shared Function EffectiveBasis(ByVal policy As SilaOrderBillingPolicy,
+    Friend Shared Function EffectiveBasis(ByVal policy As VelratoOrderBillingPolicy,
                                           ByVal basis As SilaOrderBillBasis) As SilaOrderBillBasis
         ' FromOrdered always means Ordered, whatever the caller asked for. Both honours an
         ' explicit Ordered and turns every other basis, Auto included, into Received. Any
         ' other policy always means Received.
         Select Case policy
-            Case SilaOrderBillingPolicy.FromOrdered
+            Case VelratoOrderBillingPolicy.FromOrdered
                 Return SilaOrderBillBasis.Ordered
-            Case SilaOrderBillingPolicy.Both
+            Case VelratoOrderBillingPolicy.Both
                 Return If(basis = SilaOrderBillBasis.Ordered,
                           SilaOrderBillBasis.Ordered, SilaOrderBillBasis.Received)
             Case Else
@@ -349,7 +349,7 @@ Public NotInheritable Class SilaOrderFulfilmentService
             Return result
         End If
         ' The billing policy is read once per call and applied to every line.
-        Dim policy As SilaOrderBillingPolicy =
+        Dim policy As VelratoOrderBillingPolicy =
             SilaOrderWorkflowSettings.BillingPolicy(
                 connection, transaction, orderDocType)
         For Each line As VelratoOrderLineProgress In LineProgress(

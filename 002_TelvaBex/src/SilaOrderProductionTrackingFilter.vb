@@ -8,7 +8,7 @@ Public NotInheritable Class SilaOrderProductionTrackingFilter
     Public Property SheetID As Long
     Public Property BranchID As Long
     Public Property ItemID As Long
-    Public Property State As SilaOrderProductionStateFilter = SilaOrderProductionStateFilter.Open
+    Public Property State As VelratoOrderProductionStateFilter = VelratoOrderProductionStateFilter.Open
     Public Property ProductLinesOnly As Boolean = True
     Public Property UserNo As Long
     Public Property SheetCondition As String = String.Empty

@@ -10,7 +10,7 @@ Public NotInheritable Class SilaOrderStripSnapshot
     Public Property Active As Boolean
 
     ''' <summary>Which side of the link the order is.</summary>
-    Public Property Role As SilaOrderStripRole
+    Public Property Role As VelratoOrderStripRole
 
     ''' <summary>The order's or quotation's sheet.</summary>
     Public Property SheetID As Long
@@ -22,7 +22,7 @@ Public NotInheritable Class SilaOrderStripSnapshot
     Public Property BookType As Integer
 
     ''' <summary>Resolved billing rule.</summary>
-    Public Property BillingPolicy As SilaOrderBillingPolicy = SilaOrderBillingPolicy.FromFulfilled
+    Public Property BillingPolicy As VelratoOrderBillingPolicy = VelratoOrderBillingPolicy.FromFulfilled
 
     ''' <summary>Days the delivery date may lag.</summary>
     Public Property DocumentWait As Integer
@@ -103,10 +103,10 @@ Public NotInheritable Class SilaOrderStripSnapshot
             ' Under Both, the larger of the two remainders is returned. For example, 2 left
             ' against received and 6 left against ordered gives 6.
             Select Case BillingPolicy
-                Case SilaOrderBillingPolicy.FromOrdered
+                Case VelratoOrderBillingPolicy.FromOrdered
                     Return RemainingToBillOrdered
 
-                Case SilaOrderBillingPolicy.Both
+                Case VelratoOrderBillingPolicy.Both
                     Return Math.Max(RemainingToBillReceived, RemainingToBillOrdered)
 
                 ' Covers FromFulfilled and any other policy value, so an unrecognised policy

@@ -8,5 +8,5 @@ Public NotInheritable Class SilaOrderWorkflowBook
     ''' <summary>
     ''' FromFulfilled applies when no policy is set.
     ''' </summary>
-    Public Property BillingPolicy As SilaOrderBillingPolicy = SilaOrderBillingPolicy.FromFulfilled
+    Public Property BillingPolicy As VelratoOrderBillingPolicy = VelratoOrderBillingPolicy.FromFulfilled
 End Class

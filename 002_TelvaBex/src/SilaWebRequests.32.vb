@@ -323,7 +323,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim settings = SilaOrderWorkflowSettings.ReadBook(c, tx, source.SheetID)
         ' Under the Both billing policy the client must choose received or ordered. Auto is
         ' refused here.
-        If targetKind = SilaDocumentLinkKind.Bill AndAlso settings.BillingPolicy = SilaOrderBillingPolicy.Both AndAlso basis = SilaOrderBillBasis.Auto Then Throw New SilaWebRejection("WEB_ORDER_BASIS_REQUIRED", "basis")
+        If targetKind = SilaDocumentLinkKind.Bill AndAlso settings.BillingPolicy = VelratoOrderBillingPolicy.Both AndAlso basis = SilaOrderBillBasis.Auto Then Throw New SilaWebRejection("WEB_ORDER_BASIS_REQUIRED", "basis")
         Dim sourceState = CInt(NumberOf(source.Header, "OrderState"))
         ' A waiting document is rejected before its state is read. After that, only state 1
         ' passes: 2 is closed, 3 is cancelled, and anything else is not confirmed.

@@ -6,7 +6,7 @@ Public NotInheritable Class VelratoOrderCreateRequest
     ''' Basis is Auto unless the caller sets it. Both dictionaries start as Nothing, and the
     ''' nullable date and byte start without a value.
     ''' </summary>
-    Public Property Basis As VelratoOrderBillBasis = VelratoOrderBillBasis.Auto
+    Public Property Basis As SilaOrderBillBasis = SilaOrderBillBasis.Auto
     Public Property TargetSheetID As Long
     Public Property LineQuantities As Dictionary(Of Long, Decimal)
     Public Property LinePrices As Dictionary(Of Long, Decimal)

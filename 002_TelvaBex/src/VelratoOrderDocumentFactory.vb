@@ -81,12 +81,12 @@ Public NotInheritable Class VelratoOrderDocumentFactory
 
     ''' <summary>هل يحتاج دفتر فاتورة الأمر إلى إيقاف التأثير المخزني؟ نعم إذا كان أساس الفوترة الفعلي «كميات مستلَمة»،
     ''' إذ يحرك إذن الاستلام المخزون.</summary>
-    Public Shared Function BillBookNeedsStopStock(ByVal basis As VelratoOrderBillBasis, ByVal policy As VelratoOrderBillingPolicy) As Boolean
-        Return VelratoOrderFulfilmentService.EffectiveBasis(policy, basis) = VelratoOrderBillBasis.Received
+    Public Shared Function BillBookNeedsStopStock(ByVal basis As SilaOrderBillBasis, ByVal policy As VelratoOrderBillingPolicy) As Boolean
+        Return VelratoOrderFulfilmentService.EffectiveBasis(policy, basis) = SilaOrderBillBasis.Received
     End Function
 
     ''' <summary>إن كان الأمر يعمل بالأذون فإن فاتوراته تُنشأ في دفتر موقوف التأثير المخزني مهما كان أساس الفوترة.</summary>
-    Public Shared Function BillBookNeedsStopStock(ByVal basis As VelratoOrderBillBasis, ByVal policy As VelratoOrderBillingPolicy,
+    Public Shared Function BillBookNeedsStopStock(ByVal basis As SilaOrderBillBasis, ByVal policy As VelratoOrderBillingPolicy,
                                                   ByVal orderUsesPermits As Boolean) As Boolean
         Return orderUsesPermits OrElse BillBookNeedsStopStock(basis, policy)
     End Function
@@ -379,7 +379,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
         ' Invoice of book type 1 on the effective Received basis. Each order line's cost is the
         ' quantity-weighted ItemCost of its LinkKind 1 lines in approved, live documents of book
         ' type 15. Example: 4 at 10 and 6 at 15 give (40 + 90) / 10 = 13.
-        If request.Kind = SilaDocumentLinkKind.Bill AndAlso targetBook = 1 AndAlso VelratoOrderFulfilmentService.EffectiveBasis(sourceBook.BillingPolicy, request.Basis) = VelratoOrderBillBasis.Received Then
+        If request.Kind = SilaDocumentLinkKind.Bill AndAlso targetBook = 1 AndAlso VelratoOrderFulfilmentService.EffectiveBasis(sourceBook.BillingPolicy, request.Basis) = SilaOrderBillBasis.Received Then
             ' فاتورة الكميات المستلَمة: تكلفة كل سطر هي المتوسط المرجح بالكمية من أذون الاستلام المعتمدة.
             Dim originClause As String = If(TableColumns(connection, transaction, "TblDocumentLink").Contains("Origin"), " AND ISNULL(k.Origin,0)=0", "")
             For Each costRow As DataRow In VelratoOrderWorkflowSql.Query(connection, transaction,
@@ -664,7 +664,7 @@ Public NotInheritable Class VelratoOrderDocumentFactory
 
         ' عدم وجود بقايا متبقية في الأمر يكفي لعدم إنشاء إذن تلقائي فارغ.
         If VelratoOrderFulfilmentService.RemainingLinesForTarget(connection, transaction, orderDocType, orderFatoraId,
-                                                              SilaDocumentLinkKind.Fulfil, VelratoOrderBillBasis.Auto).Count = 0 Then
+                                                              SilaDocumentLinkKind.Fulfil, SilaOrderBillBasis.Auto).Count = 0 Then
             Return result
         End If
 

@@ -104,9 +104,9 @@ Public NotInheritable Class VelratoOrderLineProgress
     End Property
 
     ''' <summary>Quantity still to bill, under the selected billing policy.</summary>
-    Public Function RemainingToBill(policy As VelratoOrderBillingPolicy, Optional basis As VelratoOrderBillBasis = VelratoOrderBillBasis.Auto) As Decimal
+    Public Function RemainingToBill(policy As VelratoOrderBillingPolicy, Optional basis As SilaOrderBillBasis = SilaOrderBillBasis.Auto) As Decimal
         ' EffectiveBasis resolves Auto against the policy before the basis is compared.
-        If VelratoOrderFulfilmentService.EffectiveBasis(policy, basis) = VelratoOrderBillBasis.Ordered Then
+        If VelratoOrderFulfilmentService.EffectiveBasis(policy, basis) = SilaOrderBillBasis.Ordered Then
             Return Math.Max(0D, Ordered - BilledAll)
         End If
         ' Here only posted deliveries are billable, while BilledAll also subtracts pending
@@ -143,8 +143,8 @@ Public NotInheritable Class VelratoOrderProgressSummary
     ''' </summary>
     Public Property Lines As List(Of VelratoOrderLineProgress) = New List(Of VelratoOrderLineProgress)()
 
-    Public Property FulfilState As VelratoOrderProgressState
-    Public Property BillState As VelratoOrderProgressState
+    Public Property FulfilState As SilaOrderProgressState
+    Public Property BillState As SilaOrderProgressState
     Public Property Ordered As Decimal
     Public Property Fulfilled As Decimal
     Public Property Billed As Decimal

@@ -19,22 +19,22 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
     Private Sub New()
     End Sub
 
-    Public Shared Function StateCaption(state As VelratoOrderProgressState, Optional feminine As Boolean = False) As String
+    Public Shared Function StateCaption(state As SilaOrderProgressState, Optional feminine As Boolean = False) As String
         Select Case state
             ' The feminine form is used for the billing caption.
-            Case VelratoOrderProgressState.Partial : Return If(feminine, "جزئية", "جزئي")
-            Case VelratoOrderProgressState.Complete : Return If(feminine, "مكتملة", "مكتمل")
+            Case SilaOrderProgressState.Partial : Return If(feminine, "جزئية", "جزئي")
+            Case SilaOrderProgressState.Complete : Return If(feminine, "مكتملة", "مكتمل")
             ' Any value other than Partial or Complete, including one read from the database,
             ' is captioned as not started.
             Case Else : Return If(feminine, "لم تبدأ", "لم يبدأ")
         End Select
     End Function
 
-    Public Shared Function OrderStateCaption(state As VelratoOrderState) As String
+    Public Shared Function OrderStateCaption(state As SilaOrderState) As String
         Select Case state
-            Case VelratoOrderState.Confirmed : Return "مؤكَّد"
-            Case VelratoOrderState.Closed : Return "مغلق"
-            Case VelratoOrderState.Cancelled : Return "ملغى"
+            Case SilaOrderState.Confirmed : Return "مؤكَّد"
+            Case SilaOrderState.Closed : Return "مغلق"
+            Case SilaOrderState.Cancelled : Return "ملغى"
             ' Any other value, including an unknown number read from the database, shows as a
             ' draft.
             Case Else : Return "مسودة"
@@ -88,7 +88,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
             If head.Rows.Count = 0 Then Return result
             result.Exists = True
             result.DocumentWait = VelratoOrderWorkflowSql.ToInt(head.Rows(0)("DocumentWait"))
-            result.OrderState = CType(VelratoOrderWorkflowSql.ToInt(head.Rows(0)("OrderState")), VelratoOrderState)
+            result.OrderState = CType(VelratoOrderWorkflowSql.ToInt(head.Rows(0)("OrderState")), SilaOrderState)
             ' The net amount is kept as a magnitude, so a negative stored net shows as
             ' positive.
             result.NetAmount = Math.Abs(VelratoOrderWorkflowSql.ToDec(head.Rows(0)("Net")))
@@ -104,8 +104,8 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                         ' Both remaining-to-bill totals are summed whatever the book's
                         ' BillingPolicy is, so the screen can show either one. Each uses the
                         ' Auto basis.
-                        result.RemainingToBillReceived += row.RemainingToBill(VelratoOrderBillingPolicy.FromFulfilled, VelratoOrderBillBasis.Auto)
-                        result.RemainingToBillOrdered += row.RemainingToBill(VelratoOrderBillingPolicy.FromOrdered, VelratoOrderBillBasis.Auto)
+                        result.RemainingToBillReceived += row.RemainingToBill(VelratoOrderBillingPolicy.FromFulfilled, SilaOrderBillBasis.Auto)
+                        result.RemainingToBillOrdered += row.RemainingToBill(VelratoOrderBillingPolicy.FromOrdered, SilaOrderBillBasis.Auto)
                         result.RemainingToOrder += row.RemainingToOrder
                         result.RemainingToProduce += row.RemainingToProduce
                         If row.ItemType = 3 Then result.HasProductLines = True
@@ -258,7 +258,7 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
                 End Select
                 ' Only a Done outcome commits. Any other outcome rolls back the whole
                 ' transaction, including whatever the state service wrote before returning.
-                If result.Outcome = VelratoOrderCommandOutcome.Done Then
+                If result.Outcome = SilaOrderCommandOutcome.Done Then
                     ' The last branch covers "reopen", because any other command has already
                     ' thrown.
                     Dim action As String = If(command = "confirm", "تأكيد الأمر",
@@ -420,17 +420,17 @@ Public NotInheritable Class VelratoOrderWorkflowScreenService
             result.Columns.Add("LateDays", GetType(Integer))
             Dim today As Date = Date.Today
             For Each row As DataRow In result.Rows
-                Dim fulfilState As VelratoOrderProgressState = CType(VelratoOrderWorkflowSql.ToInt(row("FulfilState")), VelratoOrderProgressState)
-                Dim billState As VelratoOrderProgressState = CType(VelratoOrderWorkflowSql.ToInt(row("BillState")), VelratoOrderProgressState)
-                Dim state As VelratoOrderState = CType(VelratoOrderWorkflowSql.ToInt(row("OrderState")), VelratoOrderState)
+                Dim fulfilState As SilaOrderProgressState = CType(VelratoOrderWorkflowSql.ToInt(row("FulfilState")), SilaOrderProgressState)
+                Dim billState As SilaOrderProgressState = CType(VelratoOrderWorkflowSql.ToInt(row("BillState")), SilaOrderProgressState)
+                Dim state As SilaOrderState = CType(VelratoOrderWorkflowSql.ToInt(row("OrderState")), SilaOrderState)
                 Dim purchase As Boolean = VelratoOrderWorkflowSql.ToInt(row("BookType")) = 18
                 row("FulfilCaption") = (If(purchase, "الاستلام: ", "التسليم: ")) & StateCaption(fulfilState)
                 row("BillCaption") = StateCaption(billState, True)
                 row("StateCaption") = OrderStateCaption(state)
                 ' التأخير يخص الأوامر المؤكَّدة التي لم يكتمل ترحيلها بعد فقط؛
                 ' الملغي/المغلق يتوقفان عن "التأخير" بلا طمس لتاريخ التسليم.
-                row("IsLate") = state = VelratoOrderState.Confirmed AndAlso
-                    fulfilState <> VelratoOrderProgressState.Complete AndAlso Not IsDBNull(row("ExpectedDate")) AndAlso
+                row("IsLate") = state = SilaOrderState.Confirmed AndAlso
+                    fulfilState <> SilaOrderProgressState.Complete AndAlso Not IsDBNull(row("ExpectedDate")) AndAlso
                     Convert.ToDateTime(row("ExpectedDate"), CultureInfo.InvariantCulture).Date < today
                 ' LateDays counts whole days past the expected date; for example a date three
                 ' days back gives 3. Rows that are not late get 0.

@@ -59,13 +59,13 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
         Public Property GroupNo As Long
         Public Property GroupName As String = ""
         Public Property AlreadyGranted As Boolean
-        Public Property Role As VelratoOrderWorkflowGroupRole
+        Public Property Role As SilaOrderWorkflowGroupRole
         Public Property RoleCaption As String
             Get
                 Return VelratoOrderWorkflowRoleCatalog.Caption(Role)
             End Get
             Set(value As String)
-                Dim roles() As VelratoOrderWorkflowGroupRole = VelratoOrderWorkflowRoleCatalog.Choices
+                Dim roles() As SilaOrderWorkflowGroupRole = VelratoOrderWorkflowRoleCatalog.Choices
                 For index As Integer = 0 To roles.Length - 1
                     ' The caption is compared after trimming, using ordinal comparison. An unknown
                     ' caption or null leaves Role unchanged.
@@ -176,8 +176,8 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
             Dim groupName As String = Convert.ToString(group("GroupName"), CultureInfo.InvariantCulture).Trim
             If groupName = "" Then groupName = "المجموعة " & groupNo.ToString(CultureInfo.InvariantCulture)
             ' Groups that already hold the grant are never preselected. Group 1 defaults to the
-            ' Admin role, and all others to Custom.
-            plan.Groups.Add(New GroupPlan With {.GroupNo = groupNo, .GroupName = groupName, .AlreadyGranted = already, .Include = Not already AndAlso ToInt(group("Suggested")) <> 0, .Role = If(groupNo = 1L, VelratoOrderWorkflowGroupRole.Admin, VelratoOrderWorkflowGroupRole.Custom)})
+            ' Management role, and all others to None.
+            plan.Groups.Add(New GroupPlan With {.GroupNo = groupNo, .GroupName = groupName, .AlreadyGranted = already, .Include = Not already AndAlso ToInt(group("Suggested")) <> 0, .Role = If(groupNo = 1L, SilaOrderWorkflowGroupRole.Management, SilaOrderWorkflowGroupRole.None)})
         Next
         Return plan
     End Function
@@ -327,18 +327,18 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
         Next
         ' Give each selected group access to the workflow books its role uses.
         For Each group In plan.Groups.Where(Function(item) item.Include AndAlso item.GroupNo > 0L)
-            ' Runs after the marking loop, so books marked above are linked by role. Admin, Custom
+            ' Runs after the marking loop, so books marked above are linked by role. Management, None
             ' and any other role get all ten types. Permit and production books marked or cloned
             ' later are instead passed with every included group to MarkWorkflowBook or CloneBook.
             Dim allowedDocumentTypes As String
             Select Case group.Role
-                Case VelratoOrderWorkflowGroupRole.Sales
+                Case SilaOrderWorkflowGroupRole.Sales
                     allowedDocumentTypes = "5,17"
-                Case VelratoOrderWorkflowGroupRole.Purchases
+                Case SilaOrderWorkflowGroupRole.Purchases
                     allowedDocumentTypes = "13,18"
-                Case VelratoOrderWorkflowGroupRole.Storekeeper
+                Case SilaOrderWorkflowGroupRole.Storekeeper
                     allowedDocumentTypes = "15,16"
-                Case VelratoOrderWorkflowGroupRole.Accountant
+                Case SilaOrderWorkflowGroupRole.Accountant
                     allowedDocumentTypes = "1,2,3,4,17,18"
                 Case Else
                     allowedDocumentTypes = "1,2,3,4,5,13,15,16,17,18"
@@ -441,7 +441,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
             End If
         End If
         ' Storekeeper groups also get approval of the receipt and issue permits.
-        For Each storekeeper In plan.Groups.Where(Function(item) item.Include AndAlso item.GroupNo > 0L AndAlso item.Role = VelratoOrderWorkflowGroupRole.Storekeeper)
+        For Each storekeeper In plan.Groups.Where(Function(item) item.Include AndAlso item.GroupNo > 0L AndAlso item.Role = SilaOrderWorkflowGroupRole.Storekeeper)
             ' Runs after the column grants, so the role profile read inside sees them.
             GrantStorekeeperPermitApproval(connection, transaction, storekeeper, actor, result)
         Next
