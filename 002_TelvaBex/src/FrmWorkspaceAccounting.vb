@@ -239,7 +239,7 @@ Public Class FrmWorkspaceAccounting
         pageIndicators.Controls.Add(view)
         dashboard = view
         view.InitializeDashboard(VelratoWorkspaceDashboardMode.Journals, CanViewAmounts)
-        view.SetAccessState(VelratoWorkspaceDashboardAccessState.Allowed, Nothing)
+        view.SetAccessState(SilaWorkspaceDashboardAccessState.Allowed, Nothing)
         Return view
     End Function
 
@@ -688,7 +688,7 @@ Public Class FrmWorkspaceAccounting
     Private Sub ApplyDashboardAccessState()
         _shell.ApplyAccess(_canViewDashboard, False)
         If dashboard Is Nothing OrElse Not _canViewDashboard Then Return
-        dashboard.SetAccessState(VelratoWorkspaceDashboardAccessState.Allowed, Nothing)
+        dashboard.SetAccessState(SilaWorkspaceDashboardAccessState.Allowed, Nothing)
     End Sub
 
     Private Sub Shell_IndicatorsActivated(firstTime As Boolean) Handles _shell.IndicatorsActivated
@@ -918,15 +918,15 @@ Public Class FrmWorkspaceAccounting
         Await RefreshDashboardAsync()
     End Sub
 
-    Private Async Function RunAutoAnalyticsStageAsync(token As CancellationToken) As Task(Of VelratoWorkspaceIdleAutoLoadStageResult)
+    Private Async Function RunAutoAnalyticsStageAsync(token As CancellationToken) As Task(Of SilaWorkspaceIdleAutoLoadStageResult)
         token.ThrowIfCancellationRequested()
-        If Not CanContinueIdleAutoLoad() Then Return VelratoWorkspaceIdleAutoLoadStageResult.Suppressed
+        If Not CanContinueIdleAutoLoad() Then Return SilaWorkspaceIdleAutoLoadStageResult.Suppressed
         Return Await _autoReveal.PrepareStageAsync(token)
     End Function
 
-    Private Async Function RunAutoMovementStageAsync(token As CancellationToken) As Task(Of VelratoWorkspaceIdleAutoLoadStageResult)
+    Private Async Function RunAutoMovementStageAsync(token As CancellationToken) As Task(Of SilaWorkspaceIdleAutoLoadStageResult)
         token.ThrowIfCancellationRequested()
-        If Not CanContinueIdleAutoLoad() Then Return VelratoWorkspaceIdleAutoLoadStageResult.Suppressed
+        If Not CanContinueIdleAutoLoad() Then Return SilaWorkspaceIdleAutoLoadStageResult.Suppressed
         Return Await _autoReveal.RevealStageAsync(token)
     End Function
 

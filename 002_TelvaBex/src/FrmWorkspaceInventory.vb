@@ -341,7 +341,7 @@ Public Class FrmWorkspaceInventory
         pageIndicators.Controls.Add(view)
         dashboard = view
         view.InitializeDashboard(CanViewAmounts)
-        view.SetAccessState(VelratoWorkspaceDashboardAccessState.Allowed, Nothing)
+        view.SetAccessState(SilaWorkspaceDashboardAccessState.Allowed, Nothing)
         If _cachedStores IsNot Nothing Then view.BindStores(_cachedStores)
         Return view
 
@@ -1041,7 +1041,7 @@ Public Class FrmWorkspaceInventory
     Private Sub ApplyDashboardAccessState()
 
         _shell.ApplyAccess(_canViewDashboard, _ordersTabShown)
-        If dashboard IsNot Nothing AndAlso _canViewDashboard Then dashboard.SetAccessState(VelratoWorkspaceDashboardAccessState.Allowed, Nothing)
+        If dashboard IsNot Nothing AndAlso _canViewDashboard Then dashboard.SetAccessState(SilaWorkspaceDashboardAccessState.Allowed, Nothing)
 
     End Sub
 
@@ -1324,20 +1324,20 @@ Public Class FrmWorkspaceInventory
 
     End Sub
 
-    Private Async Function RunAutoSnapshotStageAsync(token As CancellationToken) As Task(Of VelratoWorkspaceIdleAutoLoadStageResult)
+    Private Async Function RunAutoSnapshotStageAsync(token As CancellationToken) As Task(Of SilaWorkspaceIdleAutoLoadStageResult)
 
         ' Each stage re-checks cancellation and view state because the coordinator may run it some
         ' time after scheduling.
         token.ThrowIfCancellationRequested()
-        If Not CanContinueIdleAutoLoad() Then Return VelratoWorkspaceIdleAutoLoadStageResult.Suppressed
+        If Not CanContinueIdleAutoLoad() Then Return SilaWorkspaceIdleAutoLoadStageResult.Suppressed
         Return Await _autoReveal.PrepareStageAsync(token)
 
     End Function
 
-    Private Async Function RunAutoMovementStageAsync(token As CancellationToken) As Task(Of VelratoWorkspaceIdleAutoLoadStageResult)
+    Private Async Function RunAutoMovementStageAsync(token As CancellationToken) As Task(Of SilaWorkspaceIdleAutoLoadStageResult)
 
         token.ThrowIfCancellationRequested()
-        If Not CanContinueIdleAutoLoad() Then Return VelratoWorkspaceIdleAutoLoadStageResult.Suppressed
+        If Not CanContinueIdleAutoLoad() Then Return SilaWorkspaceIdleAutoLoadStageResult.Suppressed
         Return Await _autoReveal.RevealStageAsync(token)
 
     End Function

@@ -971,7 +971,7 @@ Partial Public Class FrmWorkspaceManufacturing
 
 #Region "UI and State"
     Private Sub ApplyRibbonLayout()
-        SilaWorkspaceRibbonLayoutPolicy.Apply(ribbonManufacturing, pnlRibbonHost, SilaWorkspaceRibbonPresentationMode.CommandPages)
+        SilaWorkspaceRibbonLayoutPolicy.Apply(ribbonManufacturing, pnlRibbonHost, VelratoWorkspaceRibbonPresentationMode.CommandPages)
     End Sub
 
     Private Sub WorkspaceThemeChanged(sender As Object, e As EventArgs)

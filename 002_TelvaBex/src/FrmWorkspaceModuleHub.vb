@@ -385,20 +385,20 @@ Partial Public Class FrmWorkspaceModuleHub
         Await Me.RefreshDashboardAsync()
     End Sub
 
-    Private Async Function RunAutoSummaryStageAsync(token As System.Threading.CancellationToken) As Task(Of VelratoWorkspaceIdleAutoLoadStageResult)
+    Private Async Function RunAutoSummaryStageAsync(token As System.Threading.CancellationToken) As Task(Of SilaWorkspaceIdleAutoLoadStageResult)
         token.ThrowIfCancellationRequested()
         If Not Me.CanContinueIdleAutoLoad() Then
-            Return VelratoWorkspaceIdleAutoLoadStageResult.Suppressed
+            Return SilaWorkspaceIdleAutoLoadStageResult.Suppressed
         End If
 
         Return Await Me._autoReveal.PrepareStageAsync(token)
     End Function
 
-    Private Async Function RunAutoMovementStageAsync(token As System.Threading.CancellationToken) As Task(Of VelratoWorkspaceIdleAutoLoadStageResult)
+    Private Async Function RunAutoMovementStageAsync(token As System.Threading.CancellationToken) As Task(Of SilaWorkspaceIdleAutoLoadStageResult)
         token.ThrowIfCancellationRequested()
         ' Providers without paging have no movement stage, so that stage reports Suppressed.
         If Not Me.CanContinueIdleAutoLoad() OrElse Me._pagedDashboardProvider Is Nothing Then
-            Return VelratoWorkspaceIdleAutoLoadStageResult.Suppressed
+            Return SilaWorkspaceIdleAutoLoadStageResult.Suppressed
         End If
 
         Return Await Me._autoReveal.RevealStageAsync(token)
@@ -709,7 +709,7 @@ Partial Public Class FrmWorkspaceModuleHub
         ' only when permission is granted.
         Me.moduleDashboard.Visible = True
         If Me._canViewDashboard Then
-            Me.moduleDashboard.SetAccessState(VelratoWorkspaceDashboardAccessState.Allowed, Nothing)
+            Me.moduleDashboard.SetAccessState(SilaWorkspaceDashboardAccessState.Allowed, Nothing)
         End If
     End Sub
 

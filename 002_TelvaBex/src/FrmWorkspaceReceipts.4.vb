@@ -8,11 +8,11 @@ Partial Public Class FrmWorkspaceReceipts
 
 #Region "Data Loading"
 
-    Private Async Function RunAutoMovementStageAsync(token As CancellationToken) As Task(Of VelratoWorkspaceIdleAutoLoadStageResult)
+    Private Async Function RunAutoMovementStageAsync(token As CancellationToken) As Task(Of SilaWorkspaceIdleAutoLoadStageResult)
         token.ThrowIfCancellationRequested()
         ' Stops the idle stage without error when auto-loading may not go on.
         If Not Me.CanContinueIdleAutoLoad() Then
-            Return VelratoWorkspaceIdleAutoLoadStageResult.Suppressed
+            Return SilaWorkspaceIdleAutoLoadStageResult.Suppressed
         End If
 
         Return Await Me._autoReveal.RevealStageAsync(token)

@@ -197,7 +197,7 @@ Partial Public Class FrmWorkspaceSales
     Private Sub ApplyRibbonLayout()
         ' Without a profile, one ribbon page per document type is used.
         Dim mode = If(InvoiceProfile Is Nothing, _
-                      SilaWorkspaceRibbonPresentationMode.DocumentTypePages, _
+                      VelratoWorkspaceRibbonPresentationMode.DocumentTypePages, _
                       InvoiceProfile.RibbonPresentationMode)
         SilaWorkspaceRibbonLayoutPolicy.Apply(ribbonSalesCommands, pnlRibbonHost, mode)
     End Sub

@@ -130,11 +130,11 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
                 GroupBy(Function(value) SilaWorkspaceReceiptAnalyticsContract.PrimaryAccountColumn(
                     SilaWorkspaceReceiptAnalyticsContract.ResolvePerspective(
                         value,
-                        SilaWorkspaceReceiptAccountPerspective.Automatic))).
+                        VelratoWorkspaceReceiptAccountPerspective.Automatic))).
                 ToList())
         Dim primaryColumn As String =
             SilaWorkspaceReceiptAnalyticsContract.PrimaryAccountColumn(
-                SilaWorkspaceReceiptAccountPerspective.Automatic)
+                VelratoWorkspaceReceiptAccountPerspective.Automatic)
         Dim mappedGroups As List(Of IGrouping(Of String, Integer)) = (
             groups.
                 Where(Function(group) Not String.Equals(group.Key, primaryColumn, StringComparison.OrdinalIgnoreCase)).

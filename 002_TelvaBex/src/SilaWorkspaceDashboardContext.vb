@@ -20,7 +20,7 @@ Public NotInheritable Class SilaWorkspaceDashboardContext
     Public Property SheetID As Integer
     Public Property StoreID As Integer
     Public Property CurrencyID As Integer
-    Public Property ReceiptAccountPerspective As SilaWorkspaceReceiptAccountPerspective = SilaWorkspaceReceiptAccountPerspective.Automatic
+    Public Property ReceiptAccountPerspective As VelratoWorkspaceReceiptAccountPerspective = VelratoWorkspaceReceiptAccountPerspective.Automatic
 
     Public Property DrilldownKey As String = String.Empty
     Public Property DrilldownValue As String = String.Empty

@@ -163,9 +163,9 @@ Partial Public Class UcSilaWorkspaceHome
     End Sub
 
     ''' <summary>يضبط الإجراءات الإدارية حسب مصدر البيانات الموجّه بصلاحية الوصول ويحتفظ برسائل الأدوات داخل نفس المجموعة.</summary>
-    Public Sub BindHomeUtilities(ByVal authenticated As Boolean, ByVal permitted As Func(Of SilaWorkspaceHomeUtilityKind, Boolean),
-                                 Optional ByVal sourceSvg As Func(Of SilaWorkspaceHomeUtilityKind, SvgImage) = Nothing,
-                                 Optional ByVal sourceRaster As Func(Of SilaWorkspaceHomeUtilityKind, Image) = Nothing)
+    Public Sub BindHomeUtilities(ByVal authenticated As Boolean, ByVal permitted As Func(Of VelratoWorkspaceHomeUtilityKind, Boolean),
+                                 Optional ByVal sourceSvg As Func(Of VelratoWorkspaceHomeUtilityKind, SvgImage) = Nothing,
+                                 Optional ByVal sourceRaster As Func(Of VelratoWorkspaceHomeUtilityKind, Image) = Nothing)
         ' EndUpdate runs in Finally so a failed snapshot cannot leave the grid locked.
         gridAdministration.BeginUpdate()
         Try
@@ -221,7 +221,7 @@ Partial Public Class UcSilaWorkspaceHome
         If utilities Is Nothing OrElse e.ListSourceRowIndex < 0 OrElse e.ListSourceRowIndex >= utilities.Count Then Return
         Dim utility = utilities(e.ListSourceRowIndex)
         ' The Settings utility always uses the "UtilitySettings" icon key instead of its own key.
-        Dim fallback = If(utility.Kind = SilaWorkspaceHomeUtilityKind.Settings, "UtilitySettings", utility.Key)
+        Dim fallback = If(utility.Kind = VelratoWorkspaceHomeUtilityKind.Settings, "UtilitySettings", utility.Key)
         e.Value = SourceImage(utility.SvgImage, utility.RasterImage, fallback)
     End Sub
 

@@ -162,7 +162,7 @@ Public Class UcSilaWorkspaceRibbonSurface
     End Sub
 
     Private Sub ApplyRibbonLayout()
-        SilaWorkspaceRibbonLayoutPolicy.Apply(ribbonCommands, Me, SilaWorkspaceRibbonPresentationMode.SingleSurface)
+        SilaWorkspaceRibbonLayoutPolicy.Apply(ribbonCommands, Me, VelratoWorkspaceRibbonPresentationMode.SingleSurface)
     End Sub
 
     Private Function CreateRibbonItem(command As VelratoWorkspaceCommandDefinition) As BarItem

@@ -38,7 +38,7 @@ Public Partial Class UcVelratoWorkspaceApplicationDashboardV3
     Private _requestedCanViewAmounts As Boolean = True
     Private _pendingSelection As VelratoWorkspaceDateRangeSelection
     Private _pendingAccessStateSet As Boolean
-    Private _pendingAccessState As VelratoWorkspaceDashboardAccessState = VelratoWorkspaceDashboardAccessState.Allowed
+    Private _pendingAccessState As SilaWorkspaceDashboardAccessState = SilaWorkspaceDashboardAccessState.Allowed
     Private _pendingAccessMessage As String
     Private _pendingFirstLoadKind As PendingFirstLoad = PendingFirstLoad.None
     Private _pendingFirstLoadReason As String
@@ -324,7 +324,7 @@ Public Partial Class UcVelratoWorkspaceApplicationDashboardV3
         End If
     End Sub
 
-    Public Sub SetAccessState(state As VelratoWorkspaceDashboardAccessState, _
+    Public Sub SetAccessState(state As SilaWorkspaceDashboardAccessState, _
                               Optional message As String = Nothing) _
         Implements ISilaWorkspaceDashboardView.SetAccessState
         If ViewPending Then

@@ -31,7 +31,7 @@ Public Class UcWorkspaceInventoryDashboard
     Private _analysisDimension As SilaInventoryAnalysisDimension = SilaInventoryAnalysisDimension.IncomingOutgoingDaily
     Private _trendBinding As New VelratoWorkspaceChartBindingDefinition
     Private _trendRows As New DataTable
-    Private _accessState As VelratoWorkspaceDashboardAccessState = VelratoWorkspaceDashboardAccessState.Allowed
+    Private _accessState As SilaWorkspaceDashboardAccessState = SilaWorkspaceDashboardAccessState.Allowed
     Private _accessMessage As String = String.Empty
     Private _committedDateRangeSelection As VelratoWorkspaceDateRangeSelection
     Private ReadOnly _firstLoad As SilaWorkspaceFirstLoadPlaceholder
@@ -239,9 +239,9 @@ Public Class UcWorkspaceInventoryDashboard
 
     Public Sub ApplySnapshot(snapshot As VelratoInventoryWorkspaceSnapshot)
         ' Denied survives snapshot and page updates. Only SetAccessState or ShowError replaces it.
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
         If snapshot Is Nothing Then snapshot = New VelratoInventoryWorkspaceSnapshot()
-        _accessState = VelratoWorkspaceDashboardAccessState.Allowed
+        _accessState = SilaWorkspaceDashboardAccessState.Allowed
         HideFirstLoadPresentation()
         workspaceFilterBar.SetDataAccessEnabled(True, Nothing)
 
@@ -295,12 +295,12 @@ Public Class UcWorkspaceInventoryDashboard
         ' The generic "no data" banner is used only when nothing came back and no section failed.
         ' A section error keeps its own message in that section's title instead.
         If Not hasPrimaryData AndAlso Not hasSectionError Then
-            SetAccessState(VelratoWorkspaceDashboardAccessState.Empty)
+            SetAccessState(SilaWorkspaceDashboardAccessState.Empty)
         End If
     End Sub
 
     Public Sub ApplyMovementPage(page As VelratoWorkspaceMovementPage)
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
         If page Is Nothing Then page = New VelratoWorkspaceMovementPage()
         HideFirstLoadPresentation()
         ' Each value is clamped to at least 1. A page reporting 0 total pages shows "1 / 1" with
@@ -361,41 +361,41 @@ Public Class UcWorkspaceInventoryDashboard
     End Sub
 
     Public Sub BeginLoading()
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
-        _accessState = VelratoWorkspaceDashboardAccessState.Loading
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
+        _accessState = SilaWorkspaceDashboardAccessState.Loading
         workspaceFilterBar.SetLoading(True)
     End Sub
 
     Public Sub EndLoading()
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
         ' Any state other than Denied becomes Allowed here. The banner is not touched.
-        _accessState = VelratoWorkspaceDashboardAccessState.Allowed
+        _accessState = SilaWorkspaceDashboardAccessState.Allowed
         workspaceFilterBar.SetLoading(False)
     End Sub
 
     Public Sub ShowError(message As String)
         ' This sets Error even from Denied. An empty message leaves the banner hidden while the
         ' state still changes.
-        _accessState = VelratoWorkspaceDashboardAccessState.Error
+        _accessState = SilaWorkspaceDashboardAccessState.Error
         _firstLoad.Hide()
         lblError.Text = If(message, String.Empty)
         pnlError.Visible = lblError.Text.Length > 0
     End Sub
 
     Public Sub ClearError()
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
         ' Only Error returns to Allowed. Loading and Empty keep their state while the banner is
         ' cleared.
-        If _accessState = VelratoWorkspaceDashboardAccessState.Error Then _accessState = VelratoWorkspaceDashboardAccessState.Allowed
+        If _accessState = SilaWorkspaceDashboardAccessState.Error Then _accessState = SilaWorkspaceDashboardAccessState.Allowed
         lblError.Text = String.Empty
         pnlError.Visible = False
     End Sub
 
-    Public Sub SetAccessState(state As VelratoWorkspaceDashboardAccessState, Optional message As String = Nothing)
+    Public Sub SetAccessState(state As SilaWorkspaceDashboardAccessState, Optional message As String = Nothing)
         _accessState = state
         _accessMessage = If(message, String.Empty).Trim()
 
-        If state = VelratoWorkspaceDashboardAccessState.Denied Then
+        If state = SilaWorkspaceDashboardAccessState.Denied Then
             _firstLoad.Hide()
             workspaceFilterBar.SetLoading(False)
             workspaceFilterBar.SetDataAccessEnabled(False, _accessMessage)
@@ -429,12 +429,12 @@ Public Class UcWorkspaceInventoryDashboard
             pnlError.Visible = True
         Else
             workspaceFilterBar.SetDataAccessEnabled(True, Nothing)
-            If state = VelratoWorkspaceDashboardAccessState.Empty Then
+            If state = SilaWorkspaceDashboardAccessState.Empty Then
                 _firstLoad.Hide()
                 ' The Empty state falls back to a default message when none is given.
                 lblError.Text = If(_accessMessage.Length > 0, _accessMessage, "لا توجد بيانات ضمن الفترة المحددة.")
                 pnlError.Visible = True
-            ElseIf state = VelratoWorkspaceDashboardAccessState.Error Then
+            ElseIf state = SilaWorkspaceDashboardAccessState.Error Then
                 lblError.Text = _accessMessage
                 pnlError.Visible = lblError.Text.Length > 0
             Else
@@ -523,7 +523,7 @@ Public Class UcWorkspaceInventoryDashboard
         ' The selection is stored before the Denied check, so a range chosen while access is
         ' denied is still the one used once access returns.
         _committedDateRangeSelection = selection
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
         If Not ValidateDateRange() Then Return
         ' The drilldown is cleared without notifying, because the ReloadRequested below already
         ' covers the reload.
@@ -535,14 +535,14 @@ Public Class UcWorkspaceInventoryDashboard
     End Sub
 
     Private Sub workspaceFilterBar_StoreChanged() Handles workspaceFilterBar.StoreChanged
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
         ClearDrilldown()
         _pageIndex = 1
         RaiseEvent ReloadRequested(True)
     End Sub
 
     Private Sub workspaceFilterBar_RefreshRequested() Handles workspaceFilterBar.RefreshRequested
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
 
         ' زر تحديث هو الدخول الصادق الوحيد لتخطي الكاش.
         VelratoWorkspaceAnalyticsSnapshotCache.InvalidateAll()
@@ -551,7 +551,7 @@ Public Class UcWorkspaceInventoryDashboard
     End Sub
 
     Private Sub btnRetry_Click(sender As Object, e As EventArgs) Handles btnRetry.Click
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
 
         ' زر إعادة المحاولة مسار إرادي لا يجب أن يعيد رسائل الفشل السابقة من الكاش.
         VelratoWorkspaceAnalyticsSnapshotCache.InvalidateAll()
@@ -559,7 +559,7 @@ Public Class UcWorkspaceInventoryDashboard
     End Sub
 
     Private Sub workspaceFilterBar_SearchChanged() Handles workspaceFilterBar.SearchChanged
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
         _pageIndex = 1
         ' A search change reloads only the movement grid. The drilldown and the chart stay as they
         ' are.
@@ -595,7 +595,7 @@ Public Class UcWorkspaceInventoryDashboard
 #Region " Movement grid events "
 
     Private Sub gvMovement_DoubleClick(sender As Object, e As EventArgs) Handles gvMovement.DoubleClick
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
         Dim row = gvMovement.GetFocusedDataRow()
         If row IsNot Nothing Then RaiseEvent MovementRequested(row)
     End Sub
@@ -605,7 +605,7 @@ Public Class UcWorkspaceInventoryDashboard
 #Region " Chart drilldown "
 
     Private Sub chartInventory_MouseClick(sender As Object, e As MouseEventArgs) Handles chartInventory.MouseClick
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
         Dim hitInfo = chartInventory.CalcHitInfo(e.Location, True)
         If hitInfo Is Nothing OrElse hitInfo.SeriesPoint Is Nothing Then Return
 

@@ -44,7 +44,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
     Private _drilldownValue As String = String.Empty
     Private _movementColumnDefinitions As New List(Of VelratoWorkspaceGridColumnDefinition)()
     Private _metricSlotKeys As String = String.Empty
-    Private _accessState As VelratoWorkspaceDashboardAccessState = VelratoWorkspaceDashboardAccessState.Allowed
+    Private _accessState As SilaWorkspaceDashboardAccessState = SilaWorkspaceDashboardAccessState.Allowed
     Private _accessMessage As String = String.Empty
     Private _invoiceAnalysisDimension As VelratoWorkspaceInvoiceAnalysisDimension = VelratoWorkspaceInvoiceAnalysisDimension.Daily
     Private _trendArgumentMember As String = "TrendArgument"

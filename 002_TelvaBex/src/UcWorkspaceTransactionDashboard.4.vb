@@ -7,7 +7,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
 
     Public Sub BindMovement(page As VelratoWorkspaceMovementPage, documentCaption As String)
         ' When access is denied, the grid keeps whatever it already shows.
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then
             Return
         End If
         ' A null page is treated as a freshly constructed page. Null rows are still checked below.
@@ -250,7 +250,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
 
     Private Sub RaiseReload(resetPage As Boolean)
         ' No reload is raised before initialization or when access is denied.
-        If Not _initialized OrElse _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If Not _initialized OrElse _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
         ' An inverted period shows a message and stops, without resetting the page or clearing the
         ' error.
         If EndDate < StartDate Then
@@ -293,7 +293,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
     ''' reloaded.
     ''' </summary>
     Private Sub workspaceFilterBar_SearchChanged() Handles workspaceFilterBar.SearchChanged
-        If Not _initialized OrElse _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If Not _initialized OrElse _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
         ClearError()
         ResetPage()
         RaiseEvent MovementReloadRequested()
@@ -316,7 +316,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
     End Sub
 
     Private Sub RequestPage(pageIndex As Integer)
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
         ' Out-of-range requests are clamped, and a request for the current page raises nothing.
         ' _currentPage changes before the host answers; BindMovement later sets it from the
         ' returned page.
@@ -327,7 +327,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
     End Sub
 
     Private Sub gvMovement_DoubleClick(sender As Object, e As EventArgs) Handles gvMovement.DoubleClick
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
         Dim row = gvMovement.GetFocusedDataRow()
         If row Is Nothing Then Return
         RaiseEvent MovementRequested(row)
@@ -335,12 +335,12 @@ Partial Public Class UcWorkspaceTransactionDashboard
 
     Private Sub MetricCard_Invoked(metric As VelratoWorkspaceMetric) Handles pnlMetric1.MetricInvoked, pnlMetric2.MetricInvoked, pnlMetric3.MetricInvoked, pnlMetric4.MetricInvoked, pnlMetric5.MetricInvoked, pnlMetric6.MetricInvoked
         ' Metrics without a drilldown key are not clickable targets.
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied OrElse metric Is Nothing OrElse String.IsNullOrWhiteSpace(metric.DrilldownKey) Then Return
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied OrElse metric Is Nothing OrElse String.IsNullOrWhiteSpace(metric.DrilldownKey) Then Return
         ApplyDrilldown(metric.DrilldownKey, metric.DrilldownValue, metric.Caption)
     End Sub
 
     Private Sub chartTrend_MouseClick(sender As Object, e As MouseEventArgs) Handles chartTrend.MouseClick
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
         Dim hitInfo = chartTrend.CalcHitInfo(e.Location, True)
         Dim point = hitInfo?.SeriesPoint
         If point Is Nothing Then Return
@@ -426,7 +426,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
         _invoiceAnalysisDimension = dimension
         ' No notification here, because AnalysisDimensionChanged below triggers the reload.
         If changed Then ClearDrilldown(False)
-        If Not _initialized OrElse _accessState = VelratoWorkspaceDashboardAccessState.Denied Then Return
+        If Not _initialized OrElse _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
         ' Buttons pass forceReload, so clicking the current dimension still reloads.
         If changed OrElse forceReload Then RaiseEvent AnalysisDimensionChanged()
     End Sub
@@ -442,7 +442,7 @@ Partial Public Class UcWorkspaceTransactionDashboard
     Private Sub ApplyAccountRowDrilldown(row As DataRow)
         ' Rows whose table lacks DrilldownKey or DrilldownValue are ignored. A blank key is
         ' rejected later by ApplyDrilldown.
-        If _accessState = VelratoWorkspaceDashboardAccessState.Denied OrElse
+        If _accessState = SilaWorkspaceDashboardAccessState.Denied OrElse
            row Is Nothing OrElse
            row.Table Is Nothing OrElse
            Not row.Table.Columns.Contains("DrilldownKey") OrElse

@@ -398,7 +398,7 @@ Public NotInheritable Class VelratoWorkspaceIdleAutoLoadCoordinator
             ' The staleness check comes before the result check, so a superseded run is traced as
             ' canceled rather than incomplete.
             EnsureCurrent(request, version, cancellation)
-            If summaryStage <> VelratoWorkspaceIdleAutoLoadStageResult.Committed Then
+            If summaryStage <> SilaWorkspaceIdleAutoLoadStageResult.Committed Then
                 VelratoWorkspacePerformanceTrace.Write("idle_auto.incomplete", request.ModuleKey, "scope=Summary,VisibleChart")
                 Return
             End If
@@ -410,7 +410,7 @@ Public NotInheritable Class VelratoWorkspaceIdleAutoLoadCoordinator
                 VelratoWorkspacePerformanceTrace.Write("idle_auto.stage", request.ModuleKey, "scope=MovementFirstPage")
                 Dim movementStage = Await request.LoadMovementFirstPageAsync.Invoke(cancellation.Token)
                 EnsureCurrent(request, version, cancellation)
-                If movementStage <> VelratoWorkspaceIdleAutoLoadStageResult.Committed Then
+                If movementStage <> SilaWorkspaceIdleAutoLoadStageResult.Committed Then
                     VelratoWorkspacePerformanceTrace.Write("idle_auto.incomplete", request.ModuleKey, "scope=MovementFirstPage")
                     Return
                 End If

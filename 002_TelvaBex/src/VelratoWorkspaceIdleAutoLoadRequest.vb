@@ -10,7 +10,7 @@ Public NotInheritable Class VelratoWorkspaceIdleAutoLoadRequest
     Public Property CanExecute As Func(Of Boolean)
     Public Property CanContinue As Func(Of Boolean)
     Public Property OnStarting As Action
-    Public Property LoadSummaryAndVisibleChartAsync As Func(Of CancellationToken, Task(Of VelratoWorkspaceIdleAutoLoadStageResult))
-    Public Property LoadMovementFirstPageAsync As Func(Of CancellationToken, Task(Of VelratoWorkspaceIdleAutoLoadStageResult))
+    Public Property LoadSummaryAndVisibleChartAsync As Func(Of CancellationToken, Task(Of SilaWorkspaceIdleAutoLoadStageResult))
+    Public Property LoadMovementFirstPageAsync As Func(Of CancellationToken, Task(Of SilaWorkspaceIdleAutoLoadStageResult))
     Public Property CancelActiveLoads As Action
 End Class

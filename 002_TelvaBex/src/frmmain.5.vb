@@ -320,22 +320,22 @@ Partial Public Class FrmMain
         End Try
     End Sub
 
-    Private Function WorkspaceHomeUtilitySource(kind As SilaWorkspaceHomeUtilityKind) As DevExpress.XtraBars.BarItem
+    Private Function WorkspaceHomeUtilitySource(kind As VelratoWorkspaceHomeUtilityKind) As DevExpress.XtraBars.BarItem
         Select Case kind
-            Case SilaWorkspaceHomeUtilityKind.Logout : Return BarLogout
-            Case SilaWorkspaceHomeUtilityKind.Settings : Return BarSetting
-            Case SilaWorkspaceHomeUtilityKind.Help : Return BarHelp
-            Case SilaWorkspaceHomeUtilityKind.License : Return BarActiveInfo
-            Case SilaWorkspaceHomeUtilityKind.Backup : Return BarBackups
-            Case SilaWorkspaceHomeUtilityKind.WhatsApp : Return BarWhatsApp
-            Case SilaWorkspaceHomeUtilityKind.Updates : Return BarUpdate
-            Case SilaWorkspaceHomeUtilityKind.Guide : Return BarGuide
+            Case VelratoWorkspaceHomeUtilityKind.Logout : Return BarLogout
+            Case VelratoWorkspaceHomeUtilityKind.Settings : Return BarSetting
+            Case VelratoWorkspaceHomeUtilityKind.Help : Return BarHelp
+            Case VelratoWorkspaceHomeUtilityKind.License : Return BarActiveInfo
+            Case VelratoWorkspaceHomeUtilityKind.Backup : Return BarBackups
+            Case VelratoWorkspaceHomeUtilityKind.WhatsApp : Return BarWhatsApp
+            Case VelratoWorkspaceHomeUtilityKind.Updates : Return BarUpdate
+            Case VelratoWorkspaceHomeUtilityKind.Guide : Return BarGuide
             Case Else : Return Nothing
         End Select
     End Function
 
-    Private Function WorkspaceHomeUtilityPermitted(kind As SilaWorkspaceHomeUtilityKind) As Boolean
-        If kind = SilaWorkspaceHomeUtilityKind.WhatsApp Then
+    Private Function WorkspaceHomeUtilityPermitted(kind As VelratoWorkspaceHomeUtilityKind) As Boolean
+        If kind = VelratoWorkspaceHomeUtilityKind.WhatsApp Then
             Dim userNo As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
             ' WhatsApp first needs the bar permission. Administrators are then checked against the
             ' license only, and everyone else against the ribbon item.
@@ -360,7 +360,7 @@ Partial Public Class FrmMain
             Function(kind) WorkspaceCatalogRasterImage(WorkspaceHomeUtilitySource(kind)))
     End Sub
 
-    Private Sub workspaceHome_UtilityRequested(kind As SilaWorkspaceHomeUtilityKind) Handles workspaceHome.UtilityRequested
+    Private Sub workspaceHome_UtilityRequested(kind As VelratoWorkspaceHomeUtilityKind) Handles workspaceHome.UtilityRequested
         If Not UseSilaWorkspace OrElse Not AuthenticatedSessionInitialized OrElse _preparingAuthenticatedPresentation Then Return
         If Not SilaWorkspaceHomeUtilityPolicy.IsAllowed(kind, True, AddressOf WorkspaceHomeUtilityPermitted) Then
             ' A utility that is no longer allowed is not run. The buttons are rebound so the home
@@ -368,7 +368,7 @@ Partial Public Class FrmMain
             BindWorkspaceHomeUtilities()
             Return
         End If
-        If kind = SilaWorkspaceHomeUtilityKind.Appearance Then
+        If kind = VelratoWorkspaceHomeUtilityKind.Appearance Then
             workspaceHome.ShowAppearanceMenu()
             Return
         End If
@@ -378,16 +378,16 @@ Partial Public Class FrmMain
             Select Case kind
                 ' Public utilities call the ribbon click handlers directly with Nothing as the
                 ' event args.
-                Case SilaWorkspaceHomeUtilityKind.Logout : BarLogout_ItemClick(item, Nothing)
-                Case SilaWorkspaceHomeUtilityKind.License : BarActiveInfo_ItemClick(item, Nothing)
-                Case SilaWorkspaceHomeUtilityKind.Help : BarHelp_ItemClick(item, Nothing)
-                Case SilaWorkspaceHomeUtilityKind.Backup : BarBackups_ItemClick(item, Nothing)
-                Case SilaWorkspaceHomeUtilityKind.Updates : BarUpdate_ItemClick(item, Nothing)
-                Case SilaWorkspaceHomeUtilityKind.Guide : BarGuide_ItemClick(item, Nothing)
+                Case VelratoWorkspaceHomeUtilityKind.Logout : BarLogout_ItemClick(item, Nothing)
+                Case VelratoWorkspaceHomeUtilityKind.License : BarActiveInfo_ItemClick(item, Nothing)
+                Case VelratoWorkspaceHomeUtilityKind.Help : BarHelp_ItemClick(item, Nothing)
+                Case VelratoWorkspaceHomeUtilityKind.Backup : BarBackups_ItemClick(item, Nothing)
+                Case VelratoWorkspaceHomeUtilityKind.Updates : BarUpdate_ItemClick(item, Nothing)
+                Case VelratoWorkspaceHomeUtilityKind.Guide : BarGuide_ItemClick(item, Nothing)
             End Select
             Return
         End If
-        If kind = SilaWorkspaceHomeUtilityKind.WhatsApp Then
+        If kind = VelratoWorkspaceHomeUtilityKind.WhatsApp Then
             BarWhatsApp_ItemClick(item, Nothing)
             Return
         End If
