@@ -5,7 +5,7 @@ Imports System.Text
 ''' rather than assigning them.
 ''' </summary>
 Public NotInheritable Class SilaReferenceSchemaResult
-    Public Property Status As SilaReferenceStatus = SilaReferenceStatus.Ok
+    Public Property Status As VelratoReferenceStatus = VelratoReferenceStatus.Ok
     Public Property Message As String = String.Empty
     Public Property Unchanged As Boolean
 

@@ -76,22 +76,22 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
                 Run()
 
                 ' Status still Unset means nothing stopped the run, and the message is cleared.
-                If Res.Status = SilaReferenceStatus.Unset Then Res.Message = String.Empty
+                If Res.Status = VelratoReferenceStatus.Unset Then Res.Message = String.Empty
             Catch stx As SilaReferenceStopException
                 Res.Status = stx.Status : Res.Message = stx.Message
             Catch oce As OperationCanceledException
-                Res.Status = SilaReferenceStatus.Cancelled
+                Res.Status = VelratoReferenceStatus.Cancelled
             Catch ex As Exception
                 ' Cancellation is tested before connection loss, so a cancel that also breaks a
                 ' connection is reported as Cancelled.
                 If _opt.Token.IsCancellationRequested Then
-                    Res.Status = SilaReferenceStatus.Cancelled
+                    Res.Status = VelratoReferenceStatus.Cancelled
                 ElseIf SilaReferenceSql.IsConnectionLost(ex, _src) OrElse
                        SilaReferenceSql.IsConnectionLost(ex, _tgt) Then
-                    Res.Status = SilaReferenceStatus.ConnectionLost
+                    Res.Status = VelratoReferenceStatus.ConnectionLost
                     Res.Message = SilaReferenceSql.FirstLine(ex.Message)
                 Else
-                    Res.Status = SilaReferenceStatus.Failed
+                    Res.Status = VelratoReferenceStatus.Failed
                     Res.Message = SilaReferenceSql.FirstLine(ex.Message)
                 End If
             Finally
@@ -112,9 +112,9 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
 
                 ' the failure is recorded only for an attempt that actually ran,
                 ' not for a refusal to start
-                If Res.Status <> SilaReferenceStatus.Unset AndAlso
-                   Res.Status <> SilaReferenceStatus.AlreadyRunning AndAlso
-                   Res.Status <> SilaReferenceStatus.NotAReference AndAlso _tgt IsNot Nothing Then
+                If Res.Status <> VelratoReferenceStatus.Unset AndAlso
+                   Res.Status <> VelratoReferenceStatus.AlreadyRunning AndAlso
+                   Res.Status <> VelratoReferenceStatus.NotAReference AndAlso _tgt IsNot Nothing Then
                     ' Refusals to start (AlreadyRunning, NotAReference) and runs that never opened
                     ' the target write nothing to the catalog.
                     RecordError()
@@ -172,14 +172,14 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
                                              CultureInfo.InvariantCulture),
                             "SILA-REFERENCE-COPY-V1", StringComparison.Ordinal)
                         If Not referenced Then
-                            Throw New SilaReferenceStopException(SilaReferenceStatus.NotAReference,
+                            Throw New SilaReferenceStopException(VelratoReferenceStatus.NotAReference,
                                 "The target has bookkeeping without the reference marker.")
                         End If
                     Else
                         Dim any As Integer = Convert.ToInt32(
                             t.Scalar("SELECT COUNT(*) FROM sys.objects WHERE is_ms_shipped = 0"),
                             CultureInfo.InvariantCulture)
-                        If any > 0 Then Throw New SilaReferenceStopException(SilaReferenceStatus.NotAReference,
+                        If any > 0 Then Throw New SilaReferenceStopException(VelratoReferenceStatus.NotAReference,
                            "The target database is not empty and is not a reference copy: refused.")
                     End If
                 End Using
@@ -190,7 +190,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             Catch ocex As OperationCanceledException
                 Throw
             Catch ex As Exception
-                Throw New SilaReferenceStopException(SilaReferenceStatus.TargetUnreachable,
+                Throw New SilaReferenceStopException(VelratoReferenceStatus.TargetUnreachable,
                                                      SilaReferenceSql.FirstLine(ex.Message))
             End Try
 
@@ -211,7 +211,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             Catch ocex As OperationCanceledException
                 Throw
             Catch ex As Exception
-                Throw New SilaReferenceStopException(SilaReferenceStatus.TargetUnreachable,
+                Throw New SilaReferenceStopException(VelratoReferenceStatus.TargetUnreachable,
                                                      SilaReferenceSql.FirstLine(ex.Message))
             End Try
             ' With @LockOwner = N'Session', the app lock is held for as long as this session stays
@@ -226,7 +226,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             ' sp_getapplock returns 0 or 1 when the lock is granted and a negative value when it
             ' is not.
             If gate < 0 Then
-                Throw New SilaReferenceStopException(SilaReferenceStatus.AlreadyRunning,
+                Throw New SilaReferenceStopException(VelratoReferenceStatus.AlreadyRunning,
                    "Another refresh of this reference copy is running.")
             End If
             ' the target's collation, used for the stage tables
@@ -243,7 +243,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             Catch ocex As OperationCanceledException
                 Throw
             Catch ex As Exception
-                Throw New SilaReferenceStopException(SilaReferenceStatus.SourceUnreachable,
+                Throw New SilaReferenceStopException(VelratoReferenceStatus.SourceUnreachable,
                                                      SilaReferenceSql.FirstLine(ex.Message))
             End Try
         End Sub
@@ -413,7 +413,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             SilaReferenceGuard.ApplyOn(_tgt, _policy, g)
             Res.Guard = g
             ' A status still Unset means the guard refused nothing.
-            If g.Status <> SilaReferenceStatus.Unset Then
+            If g.Status <> VelratoReferenceStatus.Unset Then
                 Throw New SilaReferenceStopException(g.Status, "Write guard: " & g.Message)
             End If
         End Sub
@@ -436,7 +436,7 @@ Partial Public NotInheritable Class SilaReferenceCopyEngine
             ' columns; the full list is in Res.UnclassifiedSecretColumns.
             If secretProblems.Count > 0 Then
                 Res.UnclassifiedSecretColumns.AddRange(secretProblems)
-                Throw New SilaReferenceStopException(SilaReferenceStatus.UnclassifiedSecretColumn,
+                Throw New SilaReferenceStopException(VelratoReferenceStatus.UnclassifiedSecretColumn,
                     "Unclassified secret-looking column(s), nothing copied: " _
                     & String.Join(", ", secretProblems.Take(10)))
             End If

@@ -90,9 +90,9 @@ Public NotInheritable Class SilaReferenceGuard
                 ApplyOn(db, policy, r)
             End Using
         Catch ex As OperationCanceledException
-            r.Status = SilaReferenceStatus.Cancelled
+            r.Status = VelratoReferenceStatus.Cancelled
         Catch ex As Exception
-            r.Status = SilaReferenceStatus.Failed
+            r.Status = VelratoReferenceStatus.Failed
             r.Message = SilaReferenceSql.FirstLine(ex.Message)
         End Try
         Return r
@@ -103,7 +103,7 @@ Public NotInheritable Class SilaReferenceGuard
         ' Without a key this is not a reference copy, and nothing in it is touched.
         Dim keyHex As String = SilaReferenceCatalog.ReadGuardKey(db)
         If String.IsNullOrEmpty(keyHex) Then
-            r.Status = SilaReferenceStatus.NotAReference
+            r.Status = VelratoReferenceStatus.NotAReference
             r.Message = "The database has no reference bookkeeping (no guard key)."
             Return
         End If
@@ -207,9 +207,9 @@ Public NotInheritable Class SilaReferenceGuard
                             "DROP TRIGGER " & SilaReferenceSql.Q(DdlTriggerName) & " ON DATABASE")
             End Using
         Catch ex As OperationCanceledException
-            r.Status = SilaReferenceStatus.Cancelled
+            r.Status = VelratoReferenceStatus.Cancelled
         Catch ex As Exception
-            r.Status = SilaReferenceStatus.Failed
+            r.Status = VelratoReferenceStatus.Failed
             r.Message = SilaReferenceSql.FirstLine(ex.Message)
         End Try
         Return r
@@ -343,9 +343,9 @@ Public NotInheritable Class SilaReferenceGuard
             ' default.
             r.Passed = (r.Failures.Count = 0)
         Catch ex As OperationCanceledException
-            r.Status = SilaReferenceStatus.Cancelled
+            r.Status = VelratoReferenceStatus.Cancelled
         Catch ex As Exception
-            r.Status = SilaReferenceStatus.Failed
+            r.Status = VelratoReferenceStatus.Failed
             r.Message = SilaReferenceSql.FirstLine(ex.Message)
         End Try
         Return r

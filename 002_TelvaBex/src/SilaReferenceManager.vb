@@ -1342,7 +1342,7 @@ Public NotInheritable Class SilaReferenceManager
         Dim verify = SilaReferenceGuard.Verify(targetCat, Env.Policy(), token)
         ' Cancellation is checked before the verification result, so a verification that was
         ' cut short never reports VerifyFailed.
-        If verify.Status = SilaReferenceStatus.Cancelled OrElse token.IsCancellationRequested Then
+        If verify.Status = VelratoReferenceStatus.Cancelled OrElse token.IsCancellationRequested Then
             Return R(SilaReferenceManagerCode.Cancelled,
                      "أُلغي تجهيز المرجع. اضغط «تفعيل المرجع» ليكمل من حيث توقف.")
         End If
@@ -1429,16 +1429,16 @@ Public NotInheritable Class SilaReferenceManager
     Private Shared Function CopyFailure(copy As VelratoReferenceRefreshResult) As SilaReferenceManagerResult
         Dim text = copy.Status.ToString() & If(copy.Message.Length > 0, " " & copy.Message, String.Empty)
         Select Case copy.Status
-            Case SilaReferenceStatus.Cancelled
+            Case VelratoReferenceStatus.Cancelled
                 Return R(SilaReferenceManagerCode.Cancelled,
                          "أُلغي تجهيز المرجع. اضغط «تفعيل المرجع» ليكمل من حيث توقف.", text)
-            Case SilaReferenceStatus.ConnectionLost, SilaReferenceStatus.SourceUnreachable
+            Case VelratoReferenceStatus.ConnectionLost, VelratoReferenceStatus.SourceUnreachable
                 Return R(SilaReferenceManagerCode.ConnectionLost,
                          "انقطع الاتصال بالشركة أثناء النسخ. اضغط «تفعيل المرجع» عند عودة الاتصال ليكمل من حيث توقف.", text)
-            Case SilaReferenceStatus.AlreadyRunning
+            Case VelratoReferenceStatus.AlreadyRunning
                 Return R(SilaReferenceManagerCode.Busy,
                          "يعمل البرنامج على المرجع الآن. انتظر حتى ينتهي.", text)
-            Case SilaReferenceStatus.TargetUnreachable
+            Case VelratoReferenceStatus.TargetUnreachable
                 Return R(SilaReferenceManagerCode.EngineFailed,
                          "تعذر تشغيل مكوّن قاعدة البيانات المحلية الآن. النسخة السابقة باقية، ويُعاد التحديث مع المزامنة التالية.", text)
             Case Else
@@ -1557,13 +1557,13 @@ Public NotInheritable Class SilaReferenceManager
         If Not copy.Success Then
             Dim m As SilaReferenceManagerResult
             Select Case copy.Status
-                Case SilaReferenceStatus.Cancelled
+                Case VelratoReferenceStatus.Cancelled
                     m = R(SilaReferenceManagerCode.Cancelled, "توقف تحديث المرجع قبل أن يكتمل. النسخة السابقة تبقى صالحة للقراءة.")
-                Case SilaReferenceStatus.ConnectionLost, SilaReferenceStatus.SourceUnreachable
+                Case VelratoReferenceStatus.ConnectionLost, VelratoReferenceStatus.SourceUnreachable
                     m = R(SilaReferenceManagerCode.ConnectionLost, "تعذر تحديث المرجع الآن لانقطاع الاتصال بالشركة. النسخة السابقة تبقى صالحة للقراءة.")
-                Case SilaReferenceStatus.AlreadyRunning
+                Case VelratoReferenceStatus.AlreadyRunning
                     m = R(SilaReferenceManagerCode.Busy, "يعمل البرنامج على المرجع الآن. انتظر حتى ينتهي.")
-                Case SilaReferenceStatus.TargetUnreachable
+                Case VelratoReferenceStatus.TargetUnreachable
                     m = R(SilaReferenceManagerCode.EngineFailed,
                           "تعذر تشغيل مكوّن قاعدة البيانات المحلية الآن. النسخة السابقة باقية، ويُعاد التحديث مع المزامنة التالية.")
                 Case Else
@@ -1768,7 +1768,7 @@ Public NotInheritable Class SilaReferenceManager
                                 Dim dropped = SilaReferenceCatalog.DropReference(WithCatalog(cs, dbName), dbName)
                                 ' A database that DropReference does not accept as a reference
                                 ' is left in place and noted. The files are removed anyway.
-                                If dropped.Status = SilaReferenceStatus.NotAReference Then
+                                If dropped.Status = VelratoReferenceStatus.NotAReference Then
                                     detail.Append("not dropped: ").Append(dropped.Message).Append(";")
                                 ElseIf Not dropped.Success Then
                                     Return R(SilaReferenceManagerCode.RemoveFailed,

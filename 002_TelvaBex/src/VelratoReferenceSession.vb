@@ -28,7 +28,7 @@ Public NotInheritable Class VelratoReferenceSession
     ''' يدخل نسخة القراءة: يتحقّق من النسخة بإثباتها، يحمّل الجلسة، ثم يُكمل دخول القراءة
     ''' في آخر خطوة عبر آلية الفرع الحالية. كل رفض يعود برسالة عربية موحّدة؛ ولا استثناء.
     ''' </summary>
-    Public Shared Function Enter(ByVal ticket As VelratoReferenceTicket) As VelratoReferenceEnterResult
+    Public Shared Function Enter(ByVal ticket As SilaReferenceTicket) As VelratoReferenceEnterResult
         Dim timer As Stopwatch = Stopwatch.StartNew()
         Dim result As VelratoReferenceEnterResult
         Try
@@ -46,12 +46,12 @@ Public NotInheritable Class VelratoReferenceSession
         Return New VelratoReferenceEnterResult() With {.Status = status, .Reason = reason, .Message = line}
     End Function
 
-    Private Shared Function EnterCore(ByVal ticket As VelratoReferenceTicket) As VelratoReferenceEnterResult
+    Private Shared Function EnterCore(ByVal ticket As SilaReferenceTicket) As VelratoReferenceEnterResult
         ' Activate below checks this again and refuses with the same status.
         If VelratoReferenceMode.Active Then Return Refuse(VelratoReferenceEnterStatus.AlreadyActive, "active", FailedLine)
-        If ticket Is Nothing OrElse Not VelratoReferenceTicket.IsCompanyKey(ticket.CompanyKey) OrElse Not VelratoOfflineActor.IsKnownActor(ticket.UserNo) Then Return Refuse(VelratoReferenceEnterStatus.CompanyUnknown, "ticket", CompanyUnknownLine)
+        If ticket Is Nothing OrElse Not SilaReferenceTicket.IsCompanyKey(ticket.CompanyKey) OrElse Not VelratoOfflineActor.IsKnownActor(ticket.UserNo) Then Return Refuse(VelratoReferenceEnterStatus.CompanyUnknown, "ticket", CompanyUnknownLine)
         Dim rootFolder As String = OfflineRoot()
-        Dim copyFolder As String = VelratoReferenceTicket.FolderOf(rootFolder, ticket.CompanyKey)
+        Dim copyFolder As String = SilaReferenceTicket.FolderOf(rootFolder, ticket.CompanyKey)
         ' The company key must match exactly, case-sensitively.
         Dim company As SilaOfflineCompanyCard = VelratoOfflineLogin.ListProvisionedCompanies(rootFolder).Companies.FirstOrDefault(Function(c) String.Equals(c.CompanyKey, ticket.CompanyKey, StringComparison.Ordinal))
         If company Is Nothing Then Return Refuse(VelratoReferenceEnterStatus.CompanyUnknown, "card", CompanyUnknownLine)
@@ -59,7 +59,7 @@ Public NotInheritable Class VelratoReferenceSession
         ' A missing decision counts as a refusal. A fixed line is used when the decision carries
         ' no message.
         If licence Is Nothing OrElse Not licence.Allowed Then Return Refuse(VelratoReferenceEnterStatus.LicenceRefused, If(licence Is Nothing, "licence", "licence-" & licence.Reason), If(licence Is Nothing OrElse String.IsNullOrEmpty(licence.Message), "تعذر التحقق من ترخيص هذا الجهاز دون اتصال. اتصل بالإنترنت وافتح البرنامج مرة.", licence.Message))
-        Dim location As VelratoReferenceLocation = VelratoReferenceLocation.Read(copyFolder)
+        Dim location As SilaReferenceLocation = SilaReferenceLocation.Read(copyFolder)
         If location Is Nothing Then Return Refuse(VelratoReferenceEnterStatus.CopyMissing, "location", CopyMissingLine)
         Dim copyCs As String = location.ConnectionString()
         Dim verifyTimer As Stopwatch = Stopwatch.StartNew()
