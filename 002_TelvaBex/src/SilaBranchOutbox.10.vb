@@ -159,7 +159,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                             Dim res As SilaOfflineReplaceResult = _store.Replace(
                                 row.Seq, kindName, payloadFor, userNo, myBranch,
                                 localDate, AppVersionText.Value)
-                            If res.Status <> SilaOfflineReplaceStatus.Replaced Then Throw New NotReadyException()
+                            If res.Status <> VelratoOfflineReplaceStatus.Ok Then Throw New NotReadyException()
                             MarkSealed(row, res.Entry.Seq, res.Entry.Ref, res.Entry.RequestId,
                                        hash, row.Gen)
                             PokeReceiptsOf(row, owner)
@@ -232,13 +232,13 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 Dim vd As SilaOfflineVoidResult = _store.CaptureVoid(
                     row.Seq, VoidAfterDepositReason, userNo, branchId, localDate,
                     AppVersionText.Value)
-                If vd.Status = SilaOfflineVoidStatus.Added Then
+                If vd.Status = VelratoOfflineVoidStatus.Ok Then
                     Run("UPDATE dbo.TblSilaBranchOutbox SET VoidSeq = @v " &
                         "WHERE Family = @f AND KeyId = @k", "@v", vd.Entry.Seq,
                         "@f", row.Family, "@k", row.KeyId)
                     ' States are reloaded so a later pass finds the new void entry in _bySeq.
                     LoadStates() : Throw New NotReadyException()
-                ElseIf vd.Status <> SilaOfflineVoidStatus.AlreadyVoided Then
+                ElseIf vd.Status <> VelratoOfflineVoidStatus.AlreadyVoided Then
                     Throw New NotReadyException()
                 Else
                     ' AlreadyVoided means an earlier pass captured the void. Its seq is read back

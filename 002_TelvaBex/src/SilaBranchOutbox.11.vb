@@ -28,7 +28,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                         ' 2147483647.
                         Dim cu As Integer = CInt(Math.Max(0L, Math.Min(2147483647L, h.UserNo)))
                         Dim vr As SilaOfflineVoidResult = _store.CaptureVoid(row.Seq, VoidReason, cu, CInt(Math.Max(0L, Math.Min(2147483647L, _contract.BranchID))), Date.Now.ToString("yyyy-MM-dd", Inv), AppVersionText.Value)
-                        If vr.Status <> SilaOfflineVoidStatus.OK AndAlso vr.Status <> SilaOfflineVoidStatus.AlreadyVoided Then
+                        If vr.Status <> VelratoOfflineVoidStatus.OK AndAlso vr.Status <> VelratoOfflineVoidStatus.AlreadyVoided Then
                             _result.NotFinished += 1
                             Return
                         End If

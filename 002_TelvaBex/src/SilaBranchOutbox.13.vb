@@ -82,7 +82,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                     ' Any void result other than Void or AlreadyVoided leaves the row unsealed and
                     ' counts it as not finished; capturing anyway would leave two live pending
                     ' entries for one document.
-                    If vr.Status <> SilaOfflineVoidStatus.Void AndAlso vr.Status <> SilaOfflineVoidStatus.AlreadyVoided Then
+                    If vr.Status <> VelratoOfflineVoidStatus.Ok AndAlso vr.Status <> VelratoOfflineVoidStatus.AlreadyVoided Then
                         _result.NotFinished += 1
                         Return
                     End If

@@ -87,7 +87,7 @@ Friend NotInheritable Class SilaOfflineDesk
         If String.IsNullOrEmpty(machine) Then reason = "machine" : Return Nothing
         Dim opened = VelratoOfflineStore.Open(rootFolder, companyKey, machine,
             Function() DateTime.UtcNow, New SilaOfflineStoreOptions() With {.MutexWaitMs = 3000})
-        If opened.Status <> SilaOfflineOpenStatus.Opened Then reason = opened.Status.ToString() : Return Nothing
+        If opened.Status <> VelratoOfflineOpenStatus.Ok Then reason = opened.Status.ToString() : Return Nothing
         If Not opened.Store.IsProvisioned Then opened.Store.Dispose() : reason = "not-provisioned" : Return Nothing
         Return opened.Store
     End Function

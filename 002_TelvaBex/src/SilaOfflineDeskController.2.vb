@@ -332,14 +332,14 @@ Partial Public NotInheritable Class SilaOfflineDeskController
                                                New SilaOfflineStoreOptions With {.MutexWaitMs = 2500})
                 ' A store that opens but is not provisioned counts as unavailable. It is disposed
                 ' below, and since its status is not InUse the loop stops without retrying.
-                If result.Status = SilaOfflineOpenStatus.Ok AndAlso result.Store IsNot Nothing AndAlso
+                If result.Status = VelratoOfflineOpenStatus.Ok AndAlso result.Store IsNot Nothing AndAlso
                    result.Store.IsProvisioned Then
                     _store = result.Store
                     _busy += 1
                     Return _store
                 End If
                 If result.Store IsNot Nothing Then result.Store.Dispose()
-                If result.Status <> SilaOfflineOpenStatus.InUse Then Exit For
+                If result.Status <> VelratoOfflineOpenStatus.InUse Then Exit For
             Next
             Return Nothing
         End SyncLock

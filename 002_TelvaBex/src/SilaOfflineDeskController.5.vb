@@ -296,13 +296,13 @@ Partial Public NotInheritable Class SilaOfflineDeskController
 
         Dim entry As SilaOfflineEntry = Nothing
         Select Case replaced.Status
-            Case SilaOfflineReplaceStatus.Ok
+            Case VelratoOfflineReplaceStatus.Ok
                 entry = replaced.Entry
                 result.ClockAdjusted = replaced.ClockAdjusted
-            Case SilaOfflineReplaceStatus.NotPending
+            Case VelratoOfflineReplaceStatus.NotPending
                 RefuseEdit(result, EditOriginalSentLine)
                 Return
-            Case SilaOfflineReplaceStatus.AlreadyVoided
+            Case VelratoOfflineReplaceStatus.AlreadyVoided
                 Dim redone = store.FindReplacement(doc.EditOfSeq)
                 ' If no replacement is found, or it cannot be read, the edit is refused as voided.
                 Dim stored = If(redone Is Nothing, Nothing, store.ReadEntry(redone.Seq))

@@ -218,7 +218,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
             line.Hidden = False
             line.FreePrice = result.AcceptsAnyPrice
             line.Blocked = False
-            line.ListPrice = If(result.Status = SilaOfflinePriceStatus.Found, New Decimal?(result.Price), Nothing)
+            line.ListPrice = If(result.Status = SilaOfflinePriceStatus.Known, New Decimal?(result.Price), Nothing)
             Return
         End If
         line.KeepPrice = False
@@ -231,7 +231,7 @@ Partial Public NotInheritable Class SilaOfflineDeskController
             ' A hidden price that would accept any value still blocks the line, because the user
             ' could not see what is being charged.
             If result.AcceptsAnyPrice Then line.Blocked = True
-        ElseIf result.Status = SilaOfflinePriceStatus.Found Then
+        ElseIf result.Status = SilaOfflinePriceStatus.Known Then
             line.ListPrice = result.Price
             ' A typed price is kept only while the line allows a free price. Otherwise it is
             ' replaced by the found price.

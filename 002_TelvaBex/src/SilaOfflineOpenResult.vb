@@ -2,7 +2,7 @@ Option Strict On
 Option Explicit On
 
 Public NotInheritable Class SilaOfflineOpenResult
-    Public Property Status As SilaOfflineOpenStatus
+    Public Property Status As VelratoOfflineOpenStatus
     Public Property Store As VelratoOfflineStore
     Public Property CorruptMoved As Integer
     Public Property GapsFilled As Integer

@@ -1,5 +1,5 @@
 Public NotInheritable Class SilaOfflineSnapshotLoadResult
-    Public Status As SilaOfflineSnapshotLoadStatus
+    Public Status As VelratoOfflineSnapshotLoadStatus
     ''' <summary>
     ''' Stays Nothing unless set; read it according to Status.
     ''' </summary>

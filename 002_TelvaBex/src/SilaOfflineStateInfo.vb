@@ -34,13 +34,13 @@ Public NotInheritable Class SilaOfflineStateInfo
 End Class
 
 Public NotInheritable Class SilaOfflineVoidResult
-    Public Property Status As SilaOfflineVoidStatus
+    Public Property Status As VelratoOfflineVoidStatus
     Public Property Entry As SilaOfflineEntry
     Public Property ClockAdjusted As Boolean
 End Class
 
 Public NotInheritable Class SilaOfflineReplaceResult
-    Public Property Status As SilaOfflineReplaceStatus
+    Public Property Status As VelratoOfflineReplaceStatus
     Public Property Entry As SilaOfflineEntry
     Public Property VoidEntry As SilaOfflineEntry
     Public Property ClockAdjusted As Boolean
@@ -71,7 +71,7 @@ Public NotInheritable Class SilaOfflineDeviceInfo
 End Class
 
 Public NotInheritable Class SilaOfflineEnvelopeResult
-    Public Property Status As SilaOfflineEnvelopeStatus
+    Public Property Status As VelratoOfflineEnvelopeStatus
     ''' <summary>
     ''' Read-only with a single list, so callers add to it and cannot replace it.
     ''' </summary>

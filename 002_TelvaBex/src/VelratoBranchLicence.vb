@@ -294,21 +294,21 @@ Public NotInheritable Class VelratoBranchLicence
                                     Optional expectedBusiness As Guid? = Nothing,
                                     Optional registryScope As String = Nothing) As SilaOfflineLicenceDecision
         Dim grant = TryRead(rootFolder, database)
-        If grant Is Nothing Then Return VelratoOfflineLicence.Refuse(VelratoOfflineLicenceOutcome.NotVerifiable, "grant-missing", Nothing)
-        If expectedRoute IsNot Nothing AndAlso Not String.Equals(expectedRoute, grant.Route, StringComparison.Ordinal) Then Return VelratoOfflineLicence.Refuse(VelratoOfflineLicenceOutcome.NotVerifiable, "grant-route", Nothing)
-        If expectedProduct IsNot Nothing AndAlso Not String.Equals(expectedProduct, grant.Product, StringComparison.OrdinalIgnoreCase) Then Return VelratoOfflineLicence.Refuse(VelratoOfflineLicenceOutcome.NotVerifiable, "grant-product", Nothing)
-        If expectedBusiness.HasValue AndAlso expectedBusiness.Value <> grant.BusinessId Then Return VelratoOfflineLicence.Refuse(VelratoOfflineLicenceOutcome.NotVerifiable, "grant-business", Nothing)
+        If grant Is Nothing Then Return VelratoOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-missing", Nothing)
+        If expectedRoute IsNot Nothing AndAlso Not String.Equals(expectedRoute, grant.Route, StringComparison.Ordinal) Then Return VelratoOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-route", Nothing)
+        If expectedProduct IsNot Nothing AndAlso Not String.Equals(expectedProduct, grant.Product, StringComparison.OrdinalIgnoreCase) Then Return VelratoOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-product", Nothing)
+        If expectedBusiness.HasValue AndAlso expectedBusiness.Value <> grant.BusinessId Then Return VelratoOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-business", Nothing)
         ' A grant with no registry scope matches any caller scope.
-        If registryScope IsNot Nothing AndAlso grant.RegistryScope.Length > 0 AndAlso Not String.Equals(registryScope, grant.RegistryScope, StringComparison.Ordinal) Then Return VelratoOfflineLicence.Refuse(VelratoOfflineLicenceOutcome.NotVerifiable, "grant-company", Nothing)
+        If registryScope IsNot Nothing AndAlso grant.RegistryScope.Length > 0 AndAlso Not String.Equals(registryScope, grant.RegistryScope, StringComparison.Ordinal) Then Return VelratoOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-company", Nothing)
         If grant.Route = "cloud" Then
             Try
                 Dim denied = ReadCloudDenial(rootFolder, database, grant.BusinessId)
                 ' A cloud grant is refused while its authority time is not newer than the
                 ' recorded denial. A denial file that exists but cannot be read is treated as
                 ' a refusal, not as "no denial".
-                If denied.HasValue AndAlso grant.CloudAuthorityUtc <= denied.Value Then Return VelratoOfflineLicence.Refuse(VelratoOfflineLicenceOutcome.NotVerifiable, "grant-cloud-denied", Nothing)
+                If denied.HasValue AndAlso grant.CloudAuthorityUtc <= denied.Value Then Return VelratoOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-cloud-denied", Nothing)
             Catch ex As Exception When Not TypeOf ex Is OutOfMemoryException
-                Return VelratoOfflineLicence.Refuse(VelratoOfflineLicenceOutcome.NotVerifiable, "grant-cloud-denial-unreadable", Nothing)
+                Return VelratoOfflineLicence.Refuse(SilaOfflineLicenceOutcome.NotVerifiable, "grant-cloud-denial-unreadable", Nothing)
             End Try
         End If
 

@@ -202,7 +202,7 @@ Public NotInheritable Class VelratoBranchMachineStore
             If Not File.Exists(Path.Combine(rootPath, storeKey, "heal.running")) Then Exit For
             Threading.Thread.Sleep(1000)
         Next
-        If res.Status <> VelratoOfflineOpenStatus.Opened Then
+        If res.Status <> VelratoOfflineOpenStatus.Ok Then
             reason = res.Status.ToString()
             Return Nothing
         End If

@@ -2,7 +2,7 @@
 ''' Outcome of checking one offline price; Reason starts empty rather than Nothing.
 ''' </summary>
 Public NotInheritable Class VelratoOfflinePrice
-    Public Status As VelratoOfflinePriceStatus
+    Public Status As SilaOfflinePriceStatus
     Public Price As Decimal
     Public Reason As String = String.Empty
     Public PriceType As Integer

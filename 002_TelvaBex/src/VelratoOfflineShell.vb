@@ -334,7 +334,7 @@ Public NotInheritable Class VelratoOfflineShell
                 .Company = company,
                 .DeviceCode = store.Device.DeviceCode,
                 .SignedInUtc = DateTime.UtcNow,
-                .Warnings = VelratoOfflineSessionWarnings.None}
+                .Warnings = SilaOfflineSessionWarnings.None}
         End Using
     End Function
     Public Shared Function OpenStoreAnyState(rootFolder As String, companyKey As String, machineHash As String,
