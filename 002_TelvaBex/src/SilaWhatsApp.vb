@@ -335,7 +335,7 @@ Public NotInheritable Class SilaWhatsAppSessionCredentialPersistence
     Private Sub New()
     End Sub
 
-    Public Shared Sub SaveAndClear(details As ZaldaTor.Core.SilaWhatsAppSessionDetails, saveCredential As Action(Of String, String))
+    Public Shared Sub SaveAndClear(details As VelratoWhatsAppSessionDetails, saveCredential As Action(Of String, String))
         If details Is Nothing Then Throw New ArgumentNullException(NameOf(details))
         If saveCredential Is Nothing Then Throw New ArgumentNullException(NameOf(saveCredential))
         Try

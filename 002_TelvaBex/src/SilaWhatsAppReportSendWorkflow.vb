@@ -46,7 +46,7 @@ Public NotInheritable Class SilaWhatsAppReportSendWorkflow
                                    ByVal message As String,
                                    ByVal exportPdf As Action(Of String),
                                    ByVal confirmPreview As Func(Of SilaWhatsAppReportPreview, Boolean),
-                                   ByVal enqueue As Func(Of String, String, SilaWhatsAppOutboxAttachment, ZaldaTor.Core.Contracts.SilaWhatsAppOutboxJob)) As SilaWhatsAppReportSendResult
+                                   ByVal enqueue As Func(Of String, String, SilaWhatsAppOutboxAttachment, SilaWhatsAppOutboxJob)) As SilaWhatsAppReportSendResult
         If exportPdf Is Nothing Then Throw New ArgumentNullException(NameOf(exportPdf))
         If confirmPreview Is Nothing Then Throw New ArgumentNullException(NameOf(confirmPreview))
         If enqueue Is Nothing Then Throw New ArgumentNullException(NameOf(enqueue))
@@ -112,7 +112,7 @@ Public NotInheritable Class SilaWhatsAppReportSendWorkflow
                                    ByVal confirmPreview As Func(Of SilaWhatsAppReportPreview, Boolean),
                                    ByVal enqueue As Func(Of Guid, String, String,
                                                           SilaWhatsAppOutboxAttachment,
-                                                          ZaldaTor.Core.Contracts.SilaWhatsAppOutboxJob)) As SilaWhatsAppReportSendResult
+                                                          SilaWhatsAppOutboxJob)) As SilaWhatsAppReportSendResult
         If preview Is Nothing OrElse preview.CommandId = Guid.Empty Then _
             Throw New ArgumentException("WA_REPORT_PREVIEW_REQUIRED", NameOf(preview))
         If exportPdf Is Nothing Then Throw New ArgumentNullException(NameOf(exportPdf))
@@ -129,7 +129,7 @@ Public NotInheritable Class SilaWhatsAppReportSendWorkflow
                                    ByVal confirmPreview As Func(Of SilaWhatsAppReportPreview, Boolean),
                                    ByVal enqueue As Func(Of Guid, String, String,
                                                           SilaWhatsAppOutboxAttachment,
-                                                          ZaldaTor.Core.Contracts.SilaWhatsAppOutboxJob)) As SilaWhatsAppReportSendResult
+                                                          SilaWhatsAppOutboxJob)) As SilaWhatsAppReportSendResult
         If preview Is Nothing OrElse preview.CommandId = Guid.Empty Then _
             Throw New ArgumentException("WA_REPORT_PREVIEW_REQUIRED", NameOf(preview))
         If confirmPreview Is Nothing Then Throw New ArgumentNullException(NameOf(confirmPreview))
@@ -144,11 +144,11 @@ Public NotInheritable Class SilaWhatsAppReportSendWorkflow
             ByVal preview As SilaWhatsAppReportPreview,
             ByVal enqueue As Func(Of Guid, String, String,
                                    SilaWhatsAppOutboxAttachment,
-                                   ZaldaTor.Core.Contracts.SilaWhatsAppOutboxJob)) _
+                                   SilaWhatsAppOutboxJob)) _
         As SilaWhatsAppReportSendResult
 
         Dim attachment As SilaWhatsAppOutboxAttachment = preview.CreateAttachment()
-        Dim job As ZaldaTor.Core.Contracts.SilaWhatsAppOutboxJob =
+        Dim job As SilaWhatsAppOutboxJob =
             enqueue(preview.CommandId, preview.RecipientE164,
                            preview.MessageText, attachment)
         ' A Nothing job throws. This keeps a failed enqueue distinct from a declined send, which

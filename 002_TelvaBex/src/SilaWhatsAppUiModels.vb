@@ -40,10 +40,10 @@ Public NotInheritable Class SilaWhatsAppArchiveFile
         End Using
     End Sub
 
-    Public Function BuildAttachment() As ZaldaTor.Core.Contracts.SilaWhatsAppOutboxAttachment
+    Public Function BuildAttachment() As SilaWhatsAppOutboxAttachment
         ' A rejected file never yields an attachment. The diagnostic code becomes the message.
         If Diagnostic.Length > 0 Then Throw New System.InvalidOperationException(Diagnostic)
-        Dim attachment As ZaldaTor.Core.Contracts.SilaWhatsAppOutboxAttachment =
+        Dim attachment As SilaWhatsAppOutboxAttachment =
             SilaWhatsAppCenterPresenter.BuildAttachment(System.IO.Path.GetFileName(LocalPath), System.IO.File.ReadAllBytes(LocalPath), Kind)
         Using hashProvider As System.Security.Cryptography.SHA256 = System.Security.Cryptography.SHA256.Create()
             Dim actual As String = System.BitConverter.ToString(
@@ -278,7 +278,7 @@ End Class
 ''' </summary>
 Public NotInheritable Class SilaWhatsAppReportSendResult
     Public Property Queued As Boolean
-    Public Property Job As ZaldaTor.Core.Contracts.SilaWhatsAppOutboxJob
+    Public Property Job As SilaWhatsAppOutboxJob
 End Class
 
 Public NotInheritable Class SilaWhatsAppDebtClaimInput

@@ -5,11 +5,11 @@ Public NotInheritable Class VelratoServiceBranchPolicy
 
     ''' <summary>
     ''' A setting that is not branch-only is always Ordinary. With branch-only on, a local copy
-    ''' makes this machine the MainDevice, and without one it is BranchOnly.
+    ''' makes this machine LocalCopyOnly (the main device), and without one it is Idle.
     ''' </summary>
     Public Shared Function RoleFor(branchOnly As Boolean, hasLocalCopy As Boolean) As VelratoServiceCompanyRole
         If Not branchOnly Then Return VelratoServiceCompanyRole.Ordinary
-        Return If(hasLocalCopy, VelratoServiceCompanyRole.MainDevice, VelratoServiceCompanyRole.BranchOnly)
+        Return If(hasLocalCopy, VelratoServiceCompanyRole.LocalCopyOnly, VelratoServiceCompanyRole.Idle)
     End Function
 
     Public Shared Function BranchOnlyAfterConfigure(requested As Boolean, previousExisted As Boolean,
