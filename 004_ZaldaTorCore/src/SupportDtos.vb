@@ -70,6 +70,10 @@ Public Enum SupportEntryPoint
     ClassicMain
     Workspace
     QrShortcut
+    MainShell
+    Settings
+    WorkspaceSettings
+    DesktopBrowser
 End Enum
 
 Public Enum SupportVoiceRecordingStage
