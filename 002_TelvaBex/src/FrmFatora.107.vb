@@ -52,7 +52,7 @@ Partial Public Class FrmFatora
 #Region "Marble wages sheet print"
 
     ' هذا المسار يطبع قائمة الفنيين الخاصة بالرخام فقط.
-    Private Async Function PrintMarbleWagesAsync(mode As SilaMarbleWagesSheetMode) As Task
+    Private Async Function PrintMarbleWagesAsync(mode As VelratoMarbleWagesSheetMode) As Task
         ' The running flag blocks a second print while one is awaiting. These early returns come
         ' before the flag is set, so they leave it untouched.
         If _isFatoraPrintRunning OrElse Not CanUseMarblePrint() Then

@@ -298,7 +298,7 @@ Partial Public Class FrmFatora
             editor.EditValue = 0L
             editor.RightToLeft = RightToLeft.Yes
             Dim args As New XtraInputBoxArgs
-            args.Caption = RptMarbleWagesSheet.ModeCaption(SilaMarbleWagesSheetMode.Internal)
+            args.Caption = RptMarbleWagesSheet.ModeCaption(VelratoMarbleWagesSheetMode.Internal)
             args.Prompt = "اختر الفني"
             args.Editor = editor
             args.DefaultResponse = 0L

@@ -545,11 +545,11 @@ Private Sub SaveCase(ByVal followUp As AfterSave)
             Return
         End If
 
-        operation.StartStep(SilaOperationStep.Validate)
+        operation.StartStep(VelratoOperationStep.Validate)
         If Not EntryIsComplete() Then Return
         Dim draft As LabExternalRequestService.Draft = BuildDraft()
 
-        operation.StartStep(SilaOperationStep.Save)
+        operation.StartStep(VelratoOperationStep.Save)
         pendingSavedId = LabExternalRequestService.Register(ConnectionString, draft, CurrentUser)
         If pendingSavedId > 0 Then
             ' The case is now durable; count it before the post-save steps begin.
@@ -562,7 +562,7 @@ Private Sub SaveCase(ByVal followUp As AfterSave)
             operation.ConfirmSucceeded()
         End If
 
-        operation.StartStep(SilaOperationStep.Post)
+        operation.StartStep(VelratoOperationStep.Post)
         ' Post the journal when the settings ask for it.
         Dim posted As String = ""
         Dim settings As LabExternalRequestService.Settings = LabExternalRequestService.ReadSettings(ConnectionString)
@@ -580,7 +580,7 @@ Private Sub SaveCase(ByVal followUp As AfterSave)
         Dim labelFeedback As String = If(followUp = AfterSave.LabelThenNextCase,
             PrintCaseLabels(pendingSavedId), "")
 
-        operation.StartStep(SilaOperationStep.Display)
+        operation.StartStep(VelratoOperationStep.Display)
         Dim feedback As String = "سُجّلت الحالة رقم " & pendingSavedId.ToString(System.Globalization.CultureInfo.CurrentCulture) &
             " لـ «" & draft.CaseName & "»." & posted & labelFeedback
 

@@ -122,7 +122,7 @@ Partial Public Class FrmMain
                     .Allowed = True,
                     .Enabled = documentCommand.Enabled AndAlso authorization.IsCommandAllowed(commandName, True),
                     .IsPinned = pinnedShortcutKeys.Contains(route.TargetKey),
-                    .Category = SilaWorkspaceShortcutCandidateCategory.Books,
+                    .Category = VelratoWorkspaceShortcutCandidateCategory.Books,
                     .ParentKey = documentTypeId.ToString(Globalization.CultureInfo.InvariantCulture),
                     .ParentCaption = If(documentTypeLabel.Length > 0,
                                             documentTypeLabel,
@@ -214,7 +214,7 @@ Partial Public Class FrmMain
                                   GetWorkspaceRibbonItemEnabledForUse(ribbonItem),
                                   catalogCommand.Enabled),
                     .IsPinned = pinnedShortcutKeys.Contains(route.TargetKey),
-                    .Category = SilaWorkspaceShortcutCandidateCategory.Reports,
+                    .Category = VelratoWorkspaceShortcutCandidateCategory.Reports,
                     .DisplayOrder = ribbonItemOrder * 1000 + documentTypeFilter
                 })
             Next
@@ -267,8 +267,8 @@ Partial Public Class FrmMain
                                    authorization.IsCommandAllowed(commandName, True),
                         .IsPinned = pinnedShortcutKeys.Contains(route.TargetKey),
                         .Category = If(isReportShortcut,
-                                       SilaWorkspaceShortcutCandidateCategory.Reports,
-                                       SilaWorkspaceShortcutCandidateCategory.OtherRoutes),
+                                       VelratoWorkspaceShortcutCandidateCategory.Reports,
+                                       VelratoWorkspaceShortcutCandidateCategory.OtherRoutes),
                         .DisplayOrder = group.DisplayOrder * 1000 + command.ItemOrder
                     })
                 Next

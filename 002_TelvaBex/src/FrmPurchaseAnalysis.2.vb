@@ -19,13 +19,13 @@ Partial Public Class FrmPurchaseAnalysis
     Public Property InitialSupplierName As String = ""
 
     ''' <summary>بُعد يُفتح به التقرير تلقائيًا.</summary>
-    Public Property InitialDimension As SilaPurchaseAnalysisDimension?
+    Public Property InitialDimension As VelratoPurchaseAnalysisDimension?
 
     ''' <summary>فترة مبدئية لفتح التقرير.</summary>
     Public Property InitialPeriodFrom As Date?
     Public Property InitialPeriodTo As Date?
 
-    Private _shownDimension As SilaPurchaseAnalysisDimension = SilaPurchaseAnalysisDimension.Supplier
+    Private _shownDimension As VelratoPurchaseAnalysisDimension = VelratoPurchaseAnalysisDimension.Supplier
 
     Public Sub New()
         InitializeComponent()
@@ -65,10 +65,10 @@ Partial Public Class FrmPurchaseAnalysis
         Return MyBase.ProcessCmdKey(msg, keyData)
     End Function
 
-    Private Function SelectedDimension() As SilaPurchaseAnalysisDimension
+    Private Function SelectedDimension() As VelratoPurchaseAnalysisDimension
         ' When nothing is selected, SelectedIndex is -1 and becomes 0, the first dimension. The
         ' cast depends on the combo items following the enum order.
-        Return CType(Math.Max(0, DimensionEditor.SelectedIndex), SilaPurchaseAnalysisDimension)
+        Return CType(Math.Max(0, DimensionEditor.SelectedIndex), VelratoPurchaseAnalysisDimension)
     End Function
 
     Private Function PeriodFrom() As Date?

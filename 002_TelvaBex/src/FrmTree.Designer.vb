@@ -12,7 +12,7 @@ Partial Class FrmTree
         Me.PanelControl1 = New DevExpress.XtraEditors.PanelControl()
         Me.ClassificationEditor = New TelvaBex.VelratoDocumentClassificationEditor()
         Me.BtnArsheef = New DevExpress.XtraEditors.SimpleButton()
-        Me.BtnStorePrice = New TelvaBex.SilaStoreCommand(VelratoStoreAction.AccountPrice, True) With {.Visible = False}
+        Me.BtnStorePrice = New TelvaBex.SilaStoreCommand(SilaStoreAction.AccountPrice, True) With {.Visible = False}
         Me.BtnExcel = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnMoveTreeHaraka = New DevExpress.XtraEditors.SimpleButton()
         Me.GroupInVisibleField = New DevExpress.XtraEditors.GroupControl()

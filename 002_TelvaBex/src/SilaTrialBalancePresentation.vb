@@ -48,11 +48,11 @@ Friend NotInheritable Class SilaTrialBalanceSnapshot
         End Try
     End Function
 
-    Public Function CreateOutput(mode As SilaTrialBalanceDisplayMode,
+    Public Function CreateOutput(mode As VelratoTrialBalanceDisplayMode,
                                  Optional includedTreeIDs As IEnumerable(Of Long) = Nothing,
                                  Optional gridFilterDescription As String = "",
                                  Optional useAllLoadedRows As Boolean = False) As SilaTrialBalanceOutput
-        If Not [Enum].IsDefined(GetType(SilaTrialBalanceDisplayMode), mode) Then Throw New ArgumentOutOfRangeException(NameOf(mode))
+        If Not [Enum].IsDefined(GetType(VelratoTrialBalanceDisplayMode), mode) Then Throw New ArgumentOutOfRangeException(NameOf(mode))
         ' Clone copies only the schema; ImportRow below then copies the values of each kept
         ' row.
         Dim output = loadedRows.Clone()
@@ -146,14 +146,14 @@ Friend NotInheritable Class SilaTrialBalanceOutput
     Private ReadOnly outputGroups As DataTable
     Private ReadOnly outputTotals As Dictionary(Of String, Decimal)
     Private ReadOnly outputRequest As SilaTrialBalanceRequest
-    Private ReadOnly outputMode As SilaTrialBalanceDisplayMode
+    Private ReadOnly outputMode As VelratoTrialBalanceDisplayMode
     Private ReadOnly outputPartial As Boolean
     Private ReadOnly outputMissingCount As Integer
     Private ReadOnly outputScope As String
     Private ReadOnly outputLoadedAt As Date
 
     Friend Sub New(rows As DataTable, groups As DataTable, totals As Dictionary(Of String, Decimal),
-                   request As SilaTrialBalanceRequest, mode As SilaTrialBalanceDisplayMode,
+                   request As SilaTrialBalanceRequest, mode As VelratoTrialBalanceDisplayMode,
                    isPartial As Boolean, missingCount As Integer, scope As String, loadedAt As Date)
         outputRows = rows.Copy()
         outputGroups = groups.Copy()
@@ -190,7 +190,7 @@ Friend NotInheritable Class SilaTrialBalanceOutput
         End Get
     End Property
 
-    Public ReadOnly Property Mode As SilaTrialBalanceDisplayMode
+    Public ReadOnly Property Mode As VelratoTrialBalanceDisplayMode
         Get
             Return outputMode
         End Get
