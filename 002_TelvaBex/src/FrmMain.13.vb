@@ -422,10 +422,10 @@ Partial Public Class FrmMain
         End If
         If String.IsNullOrWhiteSpace(sourceCommandName) Then Exit Sub
 
-        SetWorkspaceCurrentRoute(New SilaWorkspaceRouteDescriptor With {.TargetKind = VelratoWorkspaceShortcutTargetKind.DocumentBook, .ModuleKey = definition.Key, .SourceCommandName = sourceCommandName, .DocumentType = documentType, .SheetID = sheetID})
+        SetWorkspaceCurrentRoute(New SilaWorkspaceRouteDescriptor With {.TargetKind = SilaWorkspaceShortcutTargetKind.DocumentBook, .ModuleKey = definition.Key, .SourceCommandName = sourceCommandName, .DocumentType = documentType, .SheetID = sheetID})
     End Sub
 
-    Friend Sub SetWorkspaceCommandRoute(ByVal ownerForm As Form, ByVal sourceCommandName As String, ByVal targetKind As VelratoWorkspaceShortcutTargetKind, Optional ByVal documentType As Integer = 0)
+    Friend Sub SetWorkspaceCommandRoute(ByVal ownerForm As Form, ByVal sourceCommandName As String, ByVal targetKind As SilaWorkspaceShortcutTargetKind, Optional ByVal documentType As Integer = 0)
         Dim definition = GetWorkspaceModuleForOwner(ownerForm)
         If definition Is Nothing OrElse String.IsNullOrWhiteSpace(sourceCommandName) Then Exit Sub
 
@@ -488,9 +488,9 @@ Partial Public Class FrmMain
         If storedShortcut Is Nothing OrElse storedShortcut.Route Is Nothing OrElse Not storedShortcut.Route.IsValid Then Return Nothing
 
         Dim route = storedShortcut.Route
-        If route.TargetKind = VelratoWorkspaceShortcutTargetKind.ModuleApplication Then Return Nothing
+        If route.TargetKind = SilaWorkspaceShortcutTargetKind.ModuleApplication Then Return Nothing
 
-        If route.TargetKind <> VelratoWorkspaceShortcutTargetKind.DocumentBook AndAlso Not storedShortcut.IsGroupShortcut AndAlso VelratoWorkspaceDocumentCommandResolver.IsBookCommand(route.SourceCommandName) Then
+        If route.TargetKind <> SilaWorkspaceShortcutTargetKind.DocumentBook AndAlso Not storedShortcut.IsGroupShortcut AndAlso VelratoWorkspaceDocumentCommandResolver.IsBookCommand(route.SourceCommandName) Then
             Return Nothing
         End If
 
@@ -531,7 +531,7 @@ Partial Public Class FrmMain
         ' item's baseline when no module command matched.
         resolved.Enabled = commandAccess.ExecuteAllowed AndAlso If(command Is Nothing, GetItemBaseline(item), command.Enabled)
 
-        If route.TargetKind = VelratoWorkspaceShortcutTargetKind.DocumentBook Then
+        If route.TargetKind = SilaWorkspaceShortcutTargetKind.DocumentBook Then
             If Not WorkspaceShortcutSheetAllowed(route.SheetID) Then Return Nothing
 
             Dim sheet = LoadWorkspaceSheet(route.SheetID, route.DocumentType)
@@ -544,7 +544,7 @@ Partial Public Class FrmMain
             ' Gives "TypeName  |  ModuleCaption" with two spaces on each side of the bar, or the
             ' module caption alone when the type name is blank.
             resolved.Description = If(documentTypeName.Length = 0, moduleCaption, $"{documentTypeName}  |  {moduleCaption}")
-        ElseIf route.TargetKind = VelratoWorkspaceShortcutTargetKind.Report AndAlso route.DocumentType > 0 Then
+        ElseIf route.TargetKind = SilaWorkspaceShortcutTargetKind.Report AndAlso route.DocumentType > 0 Then
             Dim documentTypeName As String = Nothing
             If _workspaceShortcutDocumentTypeNames.TryGetValue(route.DocumentType, documentTypeName) AndAlso Not String.IsNullOrWhiteSpace(documentTypeName) Then
                 resolved.Caption &= " - " & documentTypeName.Trim()

@@ -133,7 +133,7 @@ Partial Public Class FrmMain
         ' document books return without feedback.
         If Not resolved.Enabled Then
             If resolved.Route IsNot Nothing AndAlso
-               resolved.Route.TargetKind = VelratoWorkspaceShortcutTargetKind.RibbonCommand Then
+               resolved.Route.TargetKind = SilaWorkspaceShortcutTargetKind.RibbonCommand Then
                 ShowWorkspaceRibbonDenial(FindWorkspaceRibbonItem(resolved.Route.SourceCommandName))
             End If
             Return
@@ -144,7 +144,7 @@ Partial Public Class FrmMain
         ' being run.
         SetWorkspaceCurrentRoute(route)
         Select Case route.TargetKind
-            Case VelratoWorkspaceShortcutTargetKind.RibbonCommand
+            Case SilaWorkspaceShortcutTargetKind.RibbonCommand
                 Dim moduleDefinition = ResolveWorkspaceShortcutModule(route)
                 Dim commandDefinition = CreateWorkspaceShortcutCommandDefinition(moduleDefinition, route)
                 If commandDefinition IsNot Nothing Then
@@ -152,9 +152,9 @@ Partial Public Class FrmMain
                 Else
                     ShowWorkspaceRibbonDenial(FindWorkspaceRibbonItem(route.SourceCommandName))
                 End If
-            Case VelratoWorkspaceShortcutTargetKind.Report
+            Case SilaWorkspaceShortcutTargetKind.Report
                 ExecuteWorkspaceShortcutReport(route)
-            Case VelratoWorkspaceShortcutTargetKind.DocumentBook
+            Case SilaWorkspaceShortcutTargetKind.DocumentBook
                 ExecuteWorkspaceDocumentBook(route, resolved.Caption)
         End Select
     End Sub

@@ -6,7 +6,7 @@ Partial Public Class FrmMain
     Private Async Function SetWorkspaceShortcutCandidatePinned(candidate As VelratoWorkspaceShortcutCandidate, requestedState As Boolean) As Task(Of VelratoWorkspaceShortcutOperationResult)
         ' Module applications and missing or invalid routes cannot be pinned, so they are rejected
         ' before any store call.
-        If candidate Is Nothing OrElse candidate.Route Is Nothing OrElse Not candidate.Route.IsValid OrElse candidate.Route.TargetKind = VelratoWorkspaceShortcutTargetKind.ModuleApplication Then
+        If candidate Is Nothing OrElse candidate.Route Is Nothing OrElse Not candidate.Route.IsValid OrElse candidate.Route.TargetKind = SilaWorkspaceShortcutTargetKind.ModuleApplication Then
             Return VelratoWorkspaceShortcutOperationResult.Failed("هذا العنصر لا يمكن تثبيته كاختصار.")
         End If
 

@@ -9,7 +9,7 @@ Partial Public Class FrmMain
 
         ' The module route is set before the command routes and does not depend on them.
         moduleDefinition.Route = New SilaWorkspaceRouteDescriptor With {
-            .TargetKind = VelratoWorkspaceShortcutTargetKind.ModuleApplication,
+            .TargetKind = SilaWorkspaceShortcutTargetKind.ModuleApplication,
             .ModuleKey = moduleDefinition.Key
         }
 
@@ -32,8 +32,8 @@ Partial Public Class FrmMain
             ' application, case-insensitively. All other commands route to a document flow.
             command.Route = New SilaWorkspaceRouteDescriptor With {
                 .TargetKind = If(applicationCommandNames.Contains(commandName),
-                                 VelratoWorkspaceShortcutTargetKind.ModuleApplication,
-                                 VelratoWorkspaceShortcutTargetKind.DocumentFlow),
+                                 SilaWorkspaceShortcutTargetKind.ModuleApplication,
+                                 SilaWorkspaceShortcutTargetKind.DocumentFlow),
                 .ModuleKey = moduleDefinition.Key,
                 .SourceCommandName = commandName,
                 .DocumentType = If(command.DocumentInfo Is Nothing,

@@ -164,7 +164,7 @@ Partial Public Class FrmSecurity
         PermissionV2FullScopeReviewPending = False
         PermissionV2FullGrantCommand = Nothing
         Dim profile = SilaPermissionV2Repository.LoadRoleProfile(groupNoValue)
-        If profile.State = VelratoRoleResourceProfileState.LoadFailed Then
+        If profile.State = SilaRoleResourceProfileState.LoadFailed Then
             PermissionV2LoadFailed = True
             XtraMessageBox.Show("تعذر تحميل صلاحيات هذه المجموعة (" & profile.Error & "). أبقينا ما هو معروض الآن، والحفظ معطل حتى يعاد فتح المجموعة بنجاح.", "صلاحيات المستخدمين", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return

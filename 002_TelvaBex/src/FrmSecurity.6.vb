@@ -198,7 +198,7 @@ Partial Public Class FrmSecurity
             Dim dr As DataRow = dt.Rows(0)
             If Not PermissionTreeV2Mode Then
                 Dim result = SilaPermissionV2Repository.LoadRoleProfile(Convert.ToInt64(groupNoValue))
-                PermissionV2LoadFailed = result.State = VelratoRoleResourceProfileState.LoadFailed
+                PermissionV2LoadFailed = result.State = SilaRoleResourceProfileState.LoadFailed
                 PermissionNativeRoleStamp = result.NativeStamp
                 If Not PermissionV2LoadFailed Then
                     PermissionV2PublicationPending = False

@@ -203,7 +203,7 @@ Partial Public Class FrmSecurity
                     Return New SilaWorkspaceRouteDescriptor() With {
                         .ModuleKey = [module].Key,
                         .SourceCommandName = sourceName,
-                        .TargetKind = VelratoWorkspaceShortcutTargetKind.RibbonCommand,
+                        .TargetKind = SilaWorkspaceShortcutTargetKind.RibbonCommand,
                         .DocumentType = VelratoWorkspaceDocumentCommandResolver.ResolveDocumentType(sourceName, command.DocumentInfo, command.BaseDocumentType)
                     }
                 End If

@@ -627,7 +627,7 @@ Public Class FrmShiftClose
         End If
 
         If Not closeResult.IsSuccess Then
-            Dim icon = If(closeResult.Outcome = VelratoShiftCloseOutcome.Unknown, MessageBoxIcon.Warning, MessageBoxIcon.Warning)
+            Dim icon = If(closeResult.Outcome = SilaShiftCloseOutcome.Unknown, MessageBoxIcon.Warning, MessageBoxIcon.Warning)
             XtraMessageBox.Show(closeResult.Message, "إقفال وردية", MessageBoxButtons.OK, icon)
             Return
         End If

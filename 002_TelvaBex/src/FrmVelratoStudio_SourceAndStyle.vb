@@ -126,14 +126,14 @@ Friend NotInheritable Class VelratoReportScopedReader
             Dim complete = result.Rows.Count <= 100000
             ' Drops the extra sentinel row, so an incomplete result holds exactly 100,000 rows.
             If Not complete Then result.Rows.RemoveAt(result.Rows.Count - 1)
-            Return New SilaReportProviderResult With {.State = VelratoReportProviderState.Ok,
+            Return New SilaReportProviderResult With {.State = SilaReportProviderState.Ok,
                                                       .Table = result, .Complete = complete}
         Catch ex As UnauthorizedAccessException
-            Return SilaReportProviderResult.Failed(VelratoReportProviderState.Denied,
+            Return SilaReportProviderResult.Failed(SilaReportProviderState.Denied,
                 "النطاق لا يسمح بقراءة هذه البيانات.")
         Catch ex As Exception
             VelratoFailureDiagnostics.Capture(ex, "ReportStudio.Provider", "", Nothing)
-            Return SilaReportProviderResult.Failed(VelratoReportProviderState.Unavailable,
+            Return SilaReportProviderResult.Failed(SilaReportProviderState.Unavailable,
                 "تعذر تنفيذ الاستعلام الأصيل.")
         End Try
     End Function

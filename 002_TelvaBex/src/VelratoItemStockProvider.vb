@@ -43,10 +43,10 @@ Friend NotInheritable Class VelratoItemStockProvider
     ''' returning, so errors for item_id and store_id are reported together, joined by " | ".
     ''' </summary>
     Public Overrides Function Load(ctx As VelratoReportStudioContext, definition As VelratoReportDefinition, resolvedPeriod As KeyValuePair(Of Date, Date), token As CancellationToken, errors As List(Of String)) As SilaReportProviderResult
-        If Not ctx.ReportAllowed(ReportFlag) Then Return SilaReportProviderResult.Failed(VelratoReportProviderState.Denied, "لا تملك صلاحية تقرير قيمة المخزون.")
+        If Not ctx.ReportAllowed(ReportFlag) Then Return SilaReportProviderResult.Failed(SilaReportProviderState.Denied, "لا تملك صلاحية تقرير قيمة المخزون.")
         Dim itemId As Long? = VelratoReportDefinition.StrictLong(definition.Params, "item_id", errors)
         Dim storeId As Long? = VelratoReportDefinition.StrictLong(definition.Params, "store_id", errors)
-        If errors.Count > 0 Then Return SilaReportProviderResult.Failed(VelratoReportProviderState.Invalid, String.Join(" | ", errors))
+        If errors.Count > 0 Then Return SilaReportProviderResult.Failed(SilaReportProviderState.Invalid, String.Join(" | ", errors))
 
         Dim sb As New StringBuilder()
         sb.Append("SELECT a.ItemID AS item_id, a.ItemName AS item_name, ISNULL(a.ItemCode,N'') AS item_code, b.StoreID AS store_id, ")
@@ -71,13 +71,13 @@ Friend NotInheritable Class VelratoItemStockProvider
         ' With no user row, only actor 0 goes on, and it gets no store lock. A user row lacking
         ' either column is denied rather than left unrestricted.
         If (urow Is Nothing AndAlso ctx.Actor <> 0) OrElse (urow IsNot Nothing AndAlso (Not urow.Table.Columns.Contains("StoreID") OrElse Not urow.Table.Columns.Contains("ChangeStore"))) Then
-            Return SilaReportProviderResult.Failed(VelratoReportProviderState.Denied, "تعذر التحقق من نطاق المخزن للمستخدم.")
+            Return SilaReportProviderResult.Failed(SilaReportProviderState.Denied, "تعذر التحقق من نطاق المخزن للمستخدم.")
         End If
         Dim lockedStore As Long = If(urow Is Nothing, 0L, CLng(OBJ.ToDec(urow("StoreID"), Nothing)))
         ' A lock applies only when the user has a store and ChangeStore is 0. The locked store
         ' then replaces any requested store, and asking for a different one is rejected.
         If lockedStore > 0 AndAlso urow IsNot Nothing AndAlso OBJ.ToDec(urow("ChangeStore"), Nothing) = 0 Then
-            If storeId.HasValue AndAlso storeId.Value > 0 AndAlso storeId.Value <> lockedStore Then Return SilaReportProviderResult.Failed(VelratoReportProviderState.Invalid, "المخزن مقفل على نطاق مستخدمك.")
+            If storeId.HasValue AndAlso storeId.Value > 0 AndAlso storeId.Value <> lockedStore Then Return SilaReportProviderResult.Failed(SilaReportProviderState.Invalid, "المخزن مقفل على نطاق مستخدمك.")
             sb.Append(" AND b.StoreID=@LockedStore")
             ps.Add(New SqlParameter("@LockedStore", SqlDbType.BigInt) With {.Value = lockedStore})
         ElseIf storeId.HasValue AndAlso storeId.Value > 0 Then

@@ -15,7 +15,7 @@ Public NotInheritable Class VelratoProjectItemVariance
     ''' there's nothing to compare against.</summary>
     Public Property Percent As Decimal?
 
-    Public Property Status As VelratoProjectItemStatus
+    Public Property Status As SilaProjectItemStatus
 
     Public ReadOnly Property Variance As Decimal
         Get

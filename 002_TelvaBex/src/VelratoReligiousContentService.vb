@@ -54,12 +54,12 @@ Public NotInheritable Class VelratoReligiousContentService
 
             ' If a confirmed rule has no Hijri day for the date, it is reported as Moonspotting.
             ' Rules that need no confirmation are always Confirmed.
-            Dim status As VelratoReligiousHijriStatus = If(rule.RequiresConfirmation AndAlso hijriDay IsNot Nothing, hijriDay.Status, If(rule.RequiresConfirmation, VelratoReligiousHijriStatus.Moonspotting, VelratoReligiousHijriStatus.Confirmed))
+            Dim status As SilaReligiousHijriStatus = If(rule.RequiresConfirmation AndAlso hijriDay IsNot Nothing, hijriDay.Status, If(rule.RequiresConfirmation, SilaReligiousHijriStatus.Moonspotting, SilaReligiousHijriStatus.Confirmed))
             result.Add(New SilaReligiousOccasion() With {
                 .Id = rule.Id,
                 .CaptionAr = rule.CaptionAr,
                 .Status = status,
-                .CanSendDefinitiveNotification = (Not rule.RequiresConfirmation) OrElse status = VelratoReligiousHijriStatus.Confirmed,
+                .CanSendDefinitiveNotification = (Not rule.RequiresConfirmation) OrElse status = SilaReligiousHijriStatus.Confirmed,
                 .Priority = rule.Priority
             })
         Next

@@ -314,15 +314,15 @@ Public NotInheritable Class VelratoReportDefinition
             Dim aggText = VelratoReportText.TrimTo(m.Value(Of String)("aggregate"), MaxMetrics)
             ' A missing or unknown aggregate leaves None and records an error; the metric is
             ' still added.
-            Dim agg As VelratoReportAggregate = VelratoReportAggregate.None
+            Dim agg As SilaReportAggregate = SilaReportAggregate.None
             Select Case aggText
-                Case "none" : agg = VelratoReportAggregate.None
-                Case "sum" : agg = VelratoReportAggregate.Sum
-                Case "count" : agg = VelratoReportAggregate.Count
-                Case "distinct" : agg = VelratoReportAggregate.Distinct
-                Case "min" : agg = VelratoReportAggregate.Min
-                Case "max" : agg = VelratoReportAggregate.Max
-                Case "weighted_average" : agg = VelratoReportAggregate.WeightedAverage
+                Case "none" : agg = SilaReportAggregate.None
+                Case "sum" : agg = SilaReportAggregate.Sum
+                Case "count" : agg = SilaReportAggregate.Count
+                Case "distinct" : agg = SilaReportAggregate.Distinct
+                Case "min" : agg = SilaReportAggregate.Min
+                Case "max" : agg = SilaReportAggregate.Max
+                Case "weighted_average" : agg = SilaReportAggregate.WeightedAverage
                 ' VB compares Nothing equal to an empty string, so this arm catches both a
                 ' missing aggregate and an empty one.
                 Case Nothing
@@ -336,7 +336,7 @@ Public NotInheritable Class VelratoReportDefinition
                 .Aggregate = agg,
                 .WeightKey = VelratoReportText.TrimTo(m.Value(Of String)("weight_key"), 80)
             }
-            If agg = VelratoReportAggregate.WeightedAverage AndAlso
+            If agg = SilaReportAggregate.WeightedAverage AndAlso
                 String.IsNullOrWhiteSpace(mb.WeightKey) Then errors.Add("المتوسط الموزون يحتاج weight_key.")
             d.Metrics.Add(mb)
         Next

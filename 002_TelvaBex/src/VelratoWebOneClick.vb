@@ -582,11 +582,11 @@ Friend NotInheritable Class VelratoWebOneClickHost
         Dim marker = VelratoWebProvisionMarker.Read()
         If marker Is Nothing Then Return VelratoWebOneClick.LinkMissing
         Select Case VelratoWebProvisionMarker.StateOf(marker.Database, marker.Server, database, dataSource)
-            Case VelratoWebProvisionMarkerState.Current
+            Case SilaWebProvisionMarkerState.Current
                 Return VelratoWebOneClick.LinkCurrent
-            Case VelratoWebProvisionMarkerState.OtherDatabase
+            Case SilaWebProvisionMarkerState.OtherDatabase
                 Return VelratoWebOneClick.LinkOtherPrefix & marker.Database
-            Case VelratoWebProvisionMarkerState.OtherServer
+            Case SilaWebProvisionMarkerState.OtherServer
                 Return VelratoWebOneClick.LinkOtherServer
         End Select
         ' Any marker state not listed counts as missing, so it is provisioned like an absent

@@ -96,7 +96,7 @@ Public NotInheritable Class VelratoWorkspaceSessionShortcutService
                             ' AddRouteParameters, which stores DocumentType and SheetID values
                             ' of 0 or less as NULL.
                             Dim route As New SilaWorkspaceRouteDescriptor With {
-                                .TargetKind = CType(ToInteger(reader("TargetKind")), VelratoWorkspaceShortcutTargetKind),
+                                .TargetKind = CType(ToInteger(reader("TargetKind")), SilaWorkspaceShortcutTargetKind),
                                 .ModuleKey = Convert.ToString(reader("ModuleKey"), CultureInfo.InvariantCulture),
                                 .SourceCommandName = Convert.ToString(reader("SourceCommandName"), CultureInfo.InvariantCulture),
                                 .DocumentType = ToInteger(reader("DocumentType")),
@@ -104,7 +104,7 @@ Public NotInheritable Class VelratoWorkspaceSessionShortcutService
                             }
                             ' Rows that fail validation or point to ModuleApplication are
                             ' skipped silently. SaveAsync uses the same rule to refuse them.
-                            If route.IsValid AndAlso route.TargetKind <> VelratoWorkspaceShortcutTargetKind.ModuleApplication Then
+                            If route.IsValid AndAlso route.TargetKind <> SilaWorkspaceShortcutTargetKind.ModuleApplication Then
                                 items.Add(New SilaWorkspaceShortcutDefinition With {
                                     .WorkspaceShortcutID = ToLong(reader("WorkspaceShortcutID")),
                                     .UserNo = sessionKey.UserNo,
@@ -126,7 +126,7 @@ Public NotInheritable Class VelratoWorkspaceSessionShortcutService
     End Function
 
     Public Async Function SaveAsync(sessionKey As VelratoWorkspaceShortcutSessionKey, route As SilaWorkspaceRouteDescriptor) As Task(Of VelratoWorkspaceShortcutOperationResult)
-        If sessionKey Is Nothing OrElse Not sessionKey.IsValid OrElse route Is Nothing OrElse Not route.IsValid OrElse route.TargetKind = VelratoWorkspaceShortcutTargetKind.ModuleApplication Then Return VelratoWorkspaceShortcutOperationResult.Failed("لا يمكن تثبيت هذا العنصر كاختصار.")
+        If sessionKey Is Nothing OrElse Not sessionKey.IsValid OrElse route Is Nothing OrElse Not route.IsValid OrElse route.TargetKind = SilaWorkspaceShortcutTargetKind.ModuleApplication Then Return VelratoWorkspaceShortcutOperationResult.Failed("لا يمكن تثبيت هذا العنصر كاختصار.")
         Dim ensureResult = Await EnsureReadyAsync(sessionKey).ConfigureAwait(False)
         If Not ensureResult.Success Then Return ensureResult
         ' Upsert keyed on UserNo and TargetKey. A matching row, even a soft-deleted one, is

@@ -517,7 +517,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
         Return _candidates.FirstOrDefault(Function(candidate)
                                               Return candidate IsNot Nothing AndAlso
                                                      candidate.Route IsNot Nothing AndAlso
-                                                     candidate.Route.TargetKind = VelratoWorkspaceShortcutTargetKind.DocumentBook AndAlso
+                                                     candidate.Route.TargetKind = SilaWorkspaceShortcutTargetKind.DocumentBook AndAlso
                                                      candidate.Route.SheetID = sheetID AndAlso
                                                      (documentType <= 0 OrElse candidate.Route.DocumentType = documentType)
                                           End Function)
@@ -734,7 +734,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutRibbonBinder
                                           candidate.Allowed AndAlso
                                           candidate.Route IsNot Nothing AndAlso
                                           candidate.Route.IsValid AndAlso
-                                          candidate.Route.TargetKind <> VelratoWorkspaceShortcutTargetKind.ModuleApplication).
+                                          candidate.Route.TargetKind <> SilaWorkspaceShortcutTargetKind.ModuleApplication).
                 GroupBy(Function(candidate) candidate.Key, StringComparer.OrdinalIgnoreCase).
                 Select(Function(group) group.First()).
                 ToList())

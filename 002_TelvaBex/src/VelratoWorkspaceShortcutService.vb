@@ -51,7 +51,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutService
                     Using reader = Await command.ExecuteReaderAsync().ConfigureAwait(False)
                         While Await reader.ReadAsync().ConfigureAwait(False)
                             Dim route As New SilaWorkspaceRouteDescriptor With {
-                                .TargetKind = CType(ToInteger(reader("TargetKind")), VelratoWorkspaceShortcutTargetKind),
+                                .TargetKind = CType(ToInteger(reader("TargetKind")), SilaWorkspaceShortcutTargetKind),
                                 .ModuleKey = Convert.ToString(reader("ModuleKey"), CultureInfo.InvariantCulture),
                                 .SourceCommandName = Convert.ToString(reader("SourceCommandName"), CultureInfo.InvariantCulture),
                                 .DocumentType = ToInteger(reader("DocumentType")),
@@ -60,7 +60,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutService
 
                             ' Invalid routes and ModuleApplication targets are never returned.
                             ' SaveAsync also refuses to store ModuleApplication targets.
-                            If route.IsValid AndAlso route.TargetKind <> VelratoWorkspaceShortcutTargetKind.ModuleApplication Then
+                            If route.IsValid AndAlso route.TargetKind <> SilaWorkspaceShortcutTargetKind.ModuleApplication Then
                                 definitions.Add(New SilaWorkspaceShortcutDefinition With {
                                     .WorkspaceShortcutID = ToLong(reader("WorkspaceShortcutID")),
                                     .UserNo = userNo,
@@ -83,7 +83,7 @@ Public NotInheritable Class VelratoWorkspaceShortcutService
     Public Async Function SaveAsync(userNo As Long, route As SilaWorkspaceRouteDescriptor) As Task(Of VelratoWorkspaceShortcutOperationResult) Implements ISilaWorkspaceShortcutService.SaveAsync
         If userNo < 0 OrElse route Is Nothing OrElse
            Not route.IsValid OrElse
-           route.TargetKind = VelratoWorkspaceShortcutTargetKind.ModuleApplication OrElse
+           route.TargetKind = SilaWorkspaceShortcutTargetKind.ModuleApplication OrElse
            String.IsNullOrWhiteSpace(ConnectionString()) Then
             Return VelratoWorkspaceShortcutOperationResult.Failed("لا يمكن تثبيت هذا العنصر كاختصار.")
         End If
