@@ -425,7 +425,7 @@ Public NotInheritable Class VelratoSlabBarcodeRecord
 End Class
 
 Public NotInheritable Class VelratoSlabSaveResult
-    Public Property Outcome As VelratoSlabSaveOutcome
+    Public Property Outcome As SilaSlabSaveOutcome
     Public Property BarcodeID As Long
     Public Property OtherItemID As Long
     Public Property Message As String

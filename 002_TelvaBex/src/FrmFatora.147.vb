@@ -254,10 +254,10 @@ Partial Public Class FrmFatora
             ' The decision uses the permission checked here on the UI thread, not the one read
             ' inside the background evaluation.
             Select Case SilaPurchaseMatchService.Decide(evaluation, acceptForm.Reason, canAcceptVariance)
-                Case SilaPurchaseVarianceDecision.ApproveAndRecord
+                Case VelratoPurchaseVarianceDecision.Accept
                     _orderWfVarianceReason = acceptForm.Reason
                     Return OrderWfApproveGate.Proceed
-                Case SilaPurchaseVarianceDecision.Hold
+                Case VelratoPurchaseVarianceDecision.Deny
                     ' Hold is honoured only when a line exceeds tolerance. Without an exceed,
                     ' choosing hold cancels the approval.
                     If Not hasExceed Then Return OrderWfApproveGate.Cancel

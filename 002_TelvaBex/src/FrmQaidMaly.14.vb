@@ -205,7 +205,7 @@ Partial Public Class FrmQaidMaly
         Dim isAutoQaid = OBJ.ToDec(QaidMalyID.Text) = 0 AndAlso OBJ.ToDec(QaidID.Text) <> 0
         Dim frame = New VelratoReportFrameInfo() With {
             .Title = If(isAutoQaid, "قيد آلي", titlePrefix & QaidMalyID.Text),
-            .Kind = SilaReportFrameKind.Document,
+            .Kind = VelratoReportFrameKind.Document,
             .BranchId = _sheetBranchId,
             .PrintedBy = Convert.ToString(UserCaption),
             .PrintedAt = Now,

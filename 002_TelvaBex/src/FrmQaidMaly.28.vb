@@ -203,7 +203,7 @@ Partial Public Class FrmQaidMaly
 
     Friend Sub QaidQuickInitializeMode()
         ' Quick grid mode is never used for MardodPayShra documents.
-        _qaidQuickGridEnabled = SilaQaidQuickGridMode.Resolve() = SilaQaidEntryMode.QuickGrid AndAlso Not MardodPayShra
+        _qaidQuickGridEnabled = SilaQaidQuickGridMode.Resolve() = VelratoQaidEntryMode.QuickGrid AndAlso Not MardodPayShra
         _qaidQuickInitFailed = False
         If _qaidQuickGridEnabled Then
             ' Two tries, each building every service again. If both fail, _qaidQuickInitFailed

@@ -483,7 +483,7 @@ Partial Public Class FrmQaidMaly
         ' Saving happens only when the dialog reported a save and the line has started.
         If save AndAlso line.HasStarted Then
             Dim result As VelratoQaidLineSaveResult = QaidQuickSaveLine(line, True, True)
-            If result.Status = VelratoQaidLineSaveStatus.Failed OrElse result.Status = VelratoQaidLineSaveStatus.Incomplete Then
+            If result.Status = SilaQaidLineSaveStatus.Failed OrElse result.Status = SilaQaidLineSaveStatus.Incomplete Then
                 QaidQuickFocusSaveIssue(line, result, colNote)
                 Return
             End If

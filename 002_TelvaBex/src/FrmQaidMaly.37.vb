@@ -37,7 +37,7 @@ Partial Public Class FrmQaidMaly
         context.CanEdit = QaidCanEditLoadedDocument() AndAlso GroupQaidRow.Enabled AndAlso OBJ.ToDec(DocumentWait.Text) = 1 AndAlso OBJ.ToDec(Del.Text) <> 1
         Dim operation = SaveStatus.BeginOperation()
         Dim result = New SilaQaidLineSaveCoordinator(writer).Save(current, context)
-        If result.Status = VelratoQaidLineSaveStatus.Saved Then
+        If result.Status = SilaQaidLineSaveStatus.Saved Then
             SaveStatus.ReportSaved(operation, "تم حفظ بند القيد")
             ' A save that needs reconciling leaves the opening snapshot and the header snapshot as
             ' they were. It only flags a reload, so later saves are refused by the check above.
@@ -92,7 +92,7 @@ Partial Public Class FrmQaidMaly
         Dim writer As New SilaQaidLineSqlWriter(OBJ.SQLconn.ConnectionString, opening.DocumentType)
         Dim operation = SaveStatus.BeginOperation()
         Dim result = New SilaQaidLineSaveCoordinator(writer).Save(current, context)
-        If result.Status = VelratoQaidLineSaveStatus.Saved Then
+        If result.Status = SilaQaidLineSaveStatus.Saved Then
             SaveStatus.ReportSaved(operation, "تم حفظ بند القيد")
             If current.RequiresReconcile Then
                 _qaidKnownSaveNeedsReload = True
@@ -109,7 +109,7 @@ Partial Public Class FrmQaidMaly
         ByVal refresh As Func(Of Long, String, Boolean), ByVal draftKey As String) As Boolean
         ' Cleared first, so every early return below leaves the last grid save marked as failed.
         QaidGridLastSaveSucceeded = False
-        If saved Is Nothing OrElse saved.Status <> VelratoQaidLineSaveStatus.Saved OrElse saved.IDNumber <= 0 Then Return False
+        If saved Is Nothing OrElse saved.Status <> SilaQaidLineSaveStatus.Saved OrElse saved.IDNumber <= 0 Then Return False
         ' The saved ID is kept even when a pending reload stops the grid from being refreshed.
         QaidGridLastSavedIDNumber = saved.IDNumber
         If _qaidKnownSaveNeedsReload OrElse _qaidUnknownSaveNeedsReload Then Return False

@@ -18,7 +18,7 @@ Friend NotInheritable Class SilaQaidSaveFeedback
     ''' handled codes.
     ''' </summary>
     Public Shared Function MessageFor(result As VelratoQaidLineSaveResult) As String
-        If result Is Nothing OrElse result.Status = SilaQaidLineSaveStatus.None OrElse
+        If result Is Nothing OrElse result.Status = SilaQaidLineSaveStatus.Empty OrElse
            result.Status = SilaQaidLineSaveStatus.Saved Then Return ""
         If IsHandledElsewhere(result) Then Return ""
         ' Passes on the writer's text only when there is some. An empty PARTY_LINK message falls

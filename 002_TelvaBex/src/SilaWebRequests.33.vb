@@ -293,9 +293,9 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim evaluation As SilaPurchaseMatchResult = SilaPurchaseMatchService.Evaluate(c, tx, doc.Value.DocType, doc.Value.FatoraID, Nothing)
         Dim canAccept As Boolean = overdeliverInvoice(SilaOrderWorkflowHost.PermissionKey(2, "varianceaccept"))
         Select Case SilaPurchaseMatchService.Decide(evaluation, reason, canAccept)
-            Case SilaPurchaseVarianceDecision.ReasonRequired
+            Case VelratoPurchaseVarianceDecision.ReasonRequired
                 Throw New SilaWebRejection("WEB_PURCHASE_VARIANCE_REASON_REQUIRED", "variance_reason")
-            Case SilaPurchaseVarianceDecision.Hold
+            Case VelratoPurchaseVarianceDecision.Deny
                 ' The held outcome carries NoSideEffects, so OrderWorkflowAfterCommand returns at
                 ' once for it and the awaiting flag set here stays in place.
                 SilaPurchaseMatchService.SetAwaiting(c, tx, doc.Value.DocType, doc.Value.FatoraID, True, user.UserNo, reason & " (سيلا ويب)")
@@ -344,7 +344,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 evaluation = SilaPurchaseMatchService.Evaluate(c, tx, result.SheetID, result.DocumentID, Nothing)
                 ' This throws before AfterTargetStateChanged and RecordAccepted run, so an
                 ' unpermitted variance records nothing.
-                If evaluation.Outcome = SilaPurchaseMatchOutcome.Evaluated AndAlso evaluation.NeedsAcceptance AndAlso Not overdeliverInvoice(SilaOrderWorkflowHost.PermissionKey(2, "varianceaccept")) Then
+                If evaluation.Outcome = VelratoPurchaseMatchOutcome.Evaluated AndAlso evaluation.NeedsAcceptance AndAlso Not overdeliverInvoice(SilaOrderWorkflowHost.PermissionKey(2, "varianceaccept")) Then
                     Throw New SilaWebRejection("WEB_PURCHASE_VARIANCE", "lines")
                 End If
             End If
@@ -352,7 +352,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' This runs for all four kinds, including cancel and delete, whenever the target has
         ' links.
         SilaOrderDocumentFactory.AfterTargetStateChanged(c, tx, result.SheetID, result.DocumentID, user.UserNo)
-        If evaluation IsNot Nothing AndAlso evaluation.Outcome = SilaPurchaseMatchOutcome.Evaluated _
+        If evaluation IsNot Nothing AndAlso evaluation.Outcome = VelratoPurchaseMatchOutcome.Evaluated _
             AndAlso evaluation.Variances.Count > 0 Then
             ' A web approve records the reason the operator typed, tagged
             ' " (سيلا ويب)".
@@ -360,7 +360,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If kind = "invoice.approve" AndAlso evaluation.NeedsAcceptance AndAlso reason = String.Empty _
                 Then Throw New SilaWebRejection("WEB_PURCHASE_VARIANCE_REASON_REQUIRED", "variance_reason")
             Dim accepted As SilaPurchaseMatchResult = SilaPurchaseMatchService.RecordAccepted(c, tx, result.SheetID, result.DocumentID, evaluation.Variances, user.UserNo, overdeliverInvoice, If(reason = String.Empty, Nothing, reason & " (سيلا ويب)"))
-            If accepted.Outcome = SilaPurchaseMatchOutcome.PermissionDenied Then
+            If accepted.Outcome = VelratoPurchaseMatchOutcome.PermissionDenied Then
                 Throw New SilaWebRejection("WEB_PURCHASE_VARIANCE", "lines")
             End If
         End If

@@ -9,21 +9,21 @@ Friend Class VelratoQaidLineValidationContext
 End Class
 
 Friend Class VelratoQaidLineValidationResult
-    Public Property State As VelratoQaidLineValidationState
+    Public Property State As SilaQaidLineValidationState
     Public Property ErrorCode As String = ""
     Public Property ErrorMessage As String = ""
     Public Property FocusField As String = ""
 
     Public Shared Function EmptyResult() As VelratoQaidLineValidationResult
         Return New VelratoQaidLineValidationResult With {
-            .State = VelratoQaidLineValidationState.Empty,
+            .State = SilaQaidLineValidationState.Empty,
             .FocusField = "Currma"
         }
     End Function
 
     Public Shared Function IncompleteResult(code As String, message As String, focusField As String) As VelratoQaidLineValidationResult
         Return New VelratoQaidLineValidationResult With {
-            .State = VelratoQaidLineValidationState.Incomplete,
+            .State = SilaQaidLineValidationState.Incomplete,
             .ErrorCode = If(code, ""),
             .ErrorMessage = If(message, ""),
             .FocusField = If(focusField, "")
@@ -32,7 +32,7 @@ Friend Class VelratoQaidLineValidationResult
 
     Public Shared Function ValidResult() As VelratoQaidLineValidationResult
         Return New VelratoQaidLineValidationResult With {
-            .State = VelratoQaidLineValidationState.Valid
+            .State = SilaQaidLineValidationState.Valid
         }
     End Function
 End Class
@@ -652,7 +652,7 @@ Friend NotInheritable Class VelratoQaidLineValidator
 End Class
 
 Friend Class VelratoQaidLineSaveResult
-    Public Property Status As VelratoQaidLineSaveStatus
+    Public Property Status As SilaQaidLineSaveStatus
     Public Property IDNumber As Long
     Public Property PersistedLine As VelratoQaidLineDraft
     Public Property ErrorMessage As String = ""
@@ -661,7 +661,7 @@ Friend Class VelratoQaidLineSaveResult
 
     Public Shared Function Success(idNumber As Long, persistedLine As VelratoQaidLineDraft) As VelratoQaidLineSaveResult
         Return New VelratoQaidLineSaveResult With {
-            .Status = VelratoQaidLineSaveStatus.Saved,
+            .Status = SilaQaidLineSaveStatus.Saved,
             .IDNumber = idNumber,
             .PersistedLine = persistedLine
         }
@@ -669,7 +669,7 @@ Friend Class VelratoQaidLineSaveResult
 
     Public Shared Function EmptyResult() As VelratoQaidLineSaveResult
         Return New VelratoQaidLineSaveResult With {
-            .Status = VelratoQaidLineSaveStatus.Empty,
+            .Status = SilaQaidLineSaveStatus.Empty,
             .FocusField = "Currma"
         }
     End Function
@@ -679,7 +679,7 @@ Friend Class VelratoQaidLineSaveResult
     ''' </summary>
     Public Shared Function Incomplete(validation As VelratoQaidLineValidationResult) As VelratoQaidLineSaveResult
         Return New VelratoQaidLineSaveResult With {
-            .Status = VelratoQaidLineSaveStatus.Incomplete,
+            .Status = SilaQaidLineSaveStatus.Incomplete,
             .ErrorCode = If(validation, New VelratoQaidLineValidationResult()).ErrorCode,
             .ErrorMessage = If(validation, New VelratoQaidLineValidationResult()).ErrorMessage,
             .FocusField = If(validation, New VelratoQaidLineValidationResult()).FocusField
@@ -693,7 +693,7 @@ Friend Class VelratoQaidLineSaveResult
     Public Shared Function Failure(message As String, Optional focusField As String = "", _
                                    Optional errorCode As String = "SAVE_FAILED") As VelratoQaidLineSaveResult
         Return New VelratoQaidLineSaveResult With {
-            .Status = VelratoQaidLineSaveStatus.Failed,
+            .Status = SilaQaidLineSaveStatus.Failed,
             .ErrorCode = If(errorCode, "SAVE_FAILED"),
             .ErrorMessage = If(message, ""),
             .FocusField = If(focusField, "")

@@ -1,0 +1,4 @@
+''' <summary>How journal lines are entered.</summary>
+Public Enum VelratoQaidEntryMode
+    QuickGrid
+End Enum

@@ -1,0 +1,5 @@
+''' <summary>Which receipt screen a receipt book opens.</summary>
+Public Enum VelratoWorkspaceReceiptFormKind
+    StandardReceipt
+    ForeignCurrencyReceipt
+End Enum
