@@ -92,7 +92,7 @@ Public Class FrmAccountTxnCategories
     End Sub
 
     Private Sub SaveClick(sender As Object, e As EventArgs) Handles BtnSave.Click
-        Dim operation As VelratoSaveStatusOperation = Nothing
+        Dim operation As SilaSaveStatusOperation = Nothing
         Try
             ' Commits the open cell into its DataRow, so the RowState filter below sees the last
             ' edit.

@@ -69,7 +69,7 @@ Public Class FrmCustomerGroups
             SaveUser.Text = User
             SaveDate.Text = Format(Now, SysDateFormat)
             SaveTime.Text = Format(Now, "HH:mm:ss")
-            Dim SaveOperation As VelratoSaveStatusOperation = SaveStatus.BeginOperation()
+            Dim SaveOperation As SilaSaveStatusOperation = SaveStatus.BeginOperation()
 
             ERR = OBJ.AddNewRowByTableName("TblCustomerGroup", Me, False, Nothing)
             If ERR <> "" Then
@@ -97,7 +97,7 @@ Public Class FrmCustomerGroups
             ' Any answer other than No goes ahead, including the Yes set when the prompt is
             ' skipped.
             If ans <> DialogResult.No Then
-                Dim SaveOperation As VelratoSaveStatusOperation = SaveStatus.BeginOperation()
+                Dim SaveOperation As SilaSaveStatusOperation = SaveStatus.BeginOperation()
                 ERR = OBJ.UpdateRowByTableName("TblCustomerGroup", "CustomerGroupID", CustomerGroupID.Text, Me, False, False, Nothing)
                 If ERR <> "" Then
                     FrmVelratoErrorDetails.ShowOpaqueFailure("تعذر تأكيد نتيجة العملية. أعد قراءة السجل قبل إعادة المحاولة.", "لم يتم تعديل السجل" & vbCrLf & ERR, "FrmCustomerGroups.BtnSave_Click", Me, MessageBoxIcon.Hand)

@@ -191,7 +191,7 @@ Public Class FrmItemCodeSeriesCard
             .IsActive = True
         }
 
-        Dim opts As VelratoSaveStatusOperation = SaveStatus.BeginOperation()
+        Dim opts As SilaSaveStatusOperation = SaveStatus.BeginOperation()
         Try
             Dim result = VelratoItemMasterDataService.SaveCodeSeries(value, _connectionString, _saveUser)
             ' A null result is treated as a failed save, with its own message.

@@ -94,7 +94,7 @@ Partial Public Class FrmItemJard
                 .DocumentClassification = If(VelratoDocumentClassification.LabelEnabled() AndAlso OBJ.ToDec(FatoraID.Text) = 0, CType(ClassificationEditor.Level, SilaDocumentClassificationLevel?), Nothing)
             }
 
-            Dim saveState As VelratoSaveStatusOperation = SaveStatus.BeginOperation()
+            Dim saveState As SilaSaveStatusOperation = SaveStatus.BeginOperation()
             Dim postResult As VelratoItemJardPostResult = VelratoItemJardPostingService.Post(request)
             ' Writing back the posted ids lets the history entry and any later edit refer to the
             ' saved document.

@@ -270,7 +270,7 @@ Partial Public Class FrmItemJardMemo
         Return lines
     End Function
 
-    Private Sub ApplySaveOutcome(chunk As List(Of SaveRequest), outcome As SaveOutcome, operation As VelratoSaveStatusOperation)
+    Private Sub ApplySaveOutcome(chunk As List(Of SaveRequest), outcome As SaveOutcome, operation As SilaSaveStatusOperation)
         _lastSaveMilliseconds = outcome.SaveMilliseconds
         If outcome.Rows IsNot Nothing Then
             ' Merging first means the reveal and error marks below find the rows that exist after

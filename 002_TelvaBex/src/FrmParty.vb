@@ -448,7 +448,7 @@ Partial Public Class FrmParty
     End Sub
 
     Private Sub SavePartyClick(ByVal sender As Object, ByVal e As EventArgs) Handles BtnSave.Click
-        Dim operation As VelratoSaveStatusOperation = Nothing
+        Dim operation As SilaSaveStatusOperation = Nothing
         Try
             ' The outcome of an earlier save is unknown, so repeating it could create a duplicate.
             If _partySaveUnknown Then Throw New InvalidOperationException("نتيجة الحفظ السابق غير مؤكدة؛ لا تكرر الحفظ قبل التحقق.")

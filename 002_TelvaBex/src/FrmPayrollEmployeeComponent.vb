@@ -212,7 +212,7 @@ Public Class FrmPayrollEmployeeComponent
     End Sub
 
     Private Sub BtnSave_Click(sender As Object, e As EventArgs) Handles BtnSave.Click
-        Dim operation As VelratoSaveStatusOperation = SaveStatus.BeginOperation()
+        Dim operation As SilaSaveStatusOperation = SaveStatus.BeginOperation()
         Dim resultId As String = VelratoPayrollService.SavePayrollEmployeeComponent(
             _employeeComponentId,
             _treeId,

@@ -57,7 +57,7 @@ Partial Class FrmSecurity
         End If
         ' New groups save without asking. Edits need confirmation, with No as the default button.
         If Not isEdit OrElse XtraMessageBox.Show("هل تريد تأكـيـد الـتـعـديـل ؟", "تأكيد الـتـعـديـل", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2) <> DialogResult.No Then
-            Dim operation As VelratoSaveStatusOperation = SaveStatus.BeginOperation()
+            Dim operation As SilaSaveStatusOperation = SaveStatus.BeginOperation()
             TelvaBexModule.ERR = SaveSecurityGroup(isEdit)
             If TelvaBexModule.ERR <> "" Then
                 Dim detailCode As String = If(SaveSecurityGroupPriorCode <> "", SaveSecurityGroupPriorCode, TelvaBexModule.ERR)

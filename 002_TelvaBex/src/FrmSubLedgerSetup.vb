@@ -355,7 +355,7 @@ Public Class FrmSubLedgerSetup
     End Sub
 
     Private Sub SaveAll(sender As Object, e As EventArgs) Handles BtnSave.Click
-        Dim operationToken As VelratoSaveStatusOperation = Nothing
+        Dim operationToken As SilaSaveStatusOperation = Nothing
         Dim committed As Boolean
         Dim completed As Boolean
         Dim baseline As String = ""

@@ -116,7 +116,7 @@ Public Class FrmSubLedgerTypeNew
             Dim classCode As String = If(selectedClassIndex <= 0 OrElse selectedClassIndex > _classCodes.Count, "", _classCodes(selectedClassIndex - 1))
             Dim selected As SilaSubLedgerTypeInfo = SelectedCustomType()
             ' If the service call throws, ReportSaved is never reached for this operation.
-            Dim operation As VelratoSaveStatusOperation = SaveStatus.BeginOperation()
+            Dim operation As SilaSaveStatusOperation = SaveStatus.BeginOperation()
             Dim row As SilaSubLedgerTypeInfo
             If selected Is Nothing Then
                 ' Item 1 is credit, and any other index is saved as debit.

@@ -292,7 +292,7 @@ Partial Public Class FrmTree
 
         If DevExpress.XtraEditors.XtraMessageBox.Show("هـل تريد تأكيد حذف الـبيانات ؟", "رسـالة",
               MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.No Then
-            Dim saveToken As VelratoSaveStatusOperation = RecordStatus.BeginOperation()
+            Dim saveToken As SilaSaveStatusOperation = RecordStatus.BeginOperation()
             ERR = VelratoTreeDeletionService.DeleteUnusedAccount(OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(TreeID.Text, Nothing)))
             If ERR <> "" Then
                 ' A non-empty result is shown as an outcome that could not be confirmed, and the

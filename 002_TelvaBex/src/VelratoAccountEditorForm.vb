@@ -1478,7 +1478,7 @@ Friend Class VelratoAccountEditorForm
         ' The context is checked again because the user, company or scope may have changed while
         ' the confirmation dialogs were open.
         If Not CheckWriteContext(If(create, Nothing, "ChEditHaraka"), currentId) Then Return
-        Dim operation As VelratoSaveStatusOperation = RecordStatus.BeginOperation()
+        Dim operation As SilaSaveStatusOperation = RecordStatus.BeginOperation()
         Dim accountName As String = TreeName.Text.Trim()
 
         Dim saved As Long
@@ -1604,7 +1604,7 @@ Friend Class VelratoAccountEditorForm
         If XtraMessageBox.Show(Me, "هل تريد حذف الحساب «" & TreeNum.Text & " - " & TreeName.Text & "»؟",
                                "حذف الحساب", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) <> DialogResult.Yes OrElse Not CheckWriteContext("ChDeleteHaraka", accountId) Then Return
         Dim accountName As String = TreeName.Text
-        Dim operation As VelratoSaveStatusOperation = RecordStatus.BeginOperation()
+        Dim operation As SilaSaveStatusOperation = RecordStatus.BeginOperation()
         Try
             VelratoAccountCardService.Delete([OBJ].SQLconn.ConnectionString, accountId, UserCan("ChDeleteHaraka"))
         Catch ex As Exception
