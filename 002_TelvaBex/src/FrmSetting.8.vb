@@ -107,7 +107,7 @@ Partial Public Class FrmSetting
         ' Set before provisioning runs, so a failure while preparing features still counts as a
         ' committed save and is shown separately.
         savedCommitted = True
-        Dim provisionResults As List(Of SilaProvisionResult) = ApplySwitchedOnProvisioning()
+        Dim provisionResults As List(Of VelratoProvisionResult) = ApplySwitchedOnProvisioning()
         SaveStatus.ReportSaved(operation, BuildSavedActionText(provisionResults))
         ' Compares against the flags as they were before this save. It must run before those flags
         ' are updated below.
@@ -165,8 +165,8 @@ Partial Public Class FrmSetting
     ''' تهيئة الميزات التي شُغّلت في هذا الحفظ ضمن الإعدادات العامة، مع عرض
     ''' ما تعذّرت تهيئته منها على المستخدم.
     ''' </summary>
-    Private Function ApplySwitchedOnProvisioning() As List(Of SilaProvisionResult)
-        Dim results As New List(Of SilaProvisionResult)
+    Private Function ApplySwitchedOnProvisioning() As List(Of VelratoProvisionResult)
+        Dim results As New List(Of VelratoProvisionResult)
         ' Only the global row (group 0) prepares features. A save for a specific group returns an
         ' empty list.
         If OBJ.ToDec(ProgGroupNo.Text, Nothing) <> 0 Then Return results
@@ -177,7 +177,7 @@ Partial Public Class FrmSetting
                 SilaFinancialStatementsSchemaService.ResolveConnectionString(""), CLng(OBJ.ToDec(User, Nothing)))
         Catch ex As Exception
             ' Turns an exception into one failed result, so the user still sees the warning below.
-            results = New List(Of SilaProvisionResult) From {New SilaProvisionResult() With {
+            results = New List(Of VelratoProvisionResult) From {New VelratoProvisionResult() With {
                 .SettingName = "Apply", .Failed = True, .Failure = ex,
                 .FailureLine = "تعذرت التهيئة التلقائية بعد الحفظ؛ أكمل التهيئة من شاشات الميزات."}}
         End Try
@@ -203,7 +203,7 @@ Partial Public Class FrmSetting
     ''' <summary>
     ''' نص تأكيد الحفظ مع ملخص لما هُيّئ من أثر الميزات.
     ''' </summary>
-    Private Shared Function BuildSavedActionText(ByVal results As List(Of SilaProvisionResult)) As String
+    Private Shared Function BuildSavedActionText(ByVal results As List(Of VelratoProvisionResult)) As String
         Dim text As String = "تم حفظ الإعدادات"
         If results IsNot Nothing Then
             For Each result In results
@@ -216,7 +216,7 @@ Partial Public Class FrmSetting
     ''' <summary>
     ''' هل أنهت دورة الأوامر تهيئتها تلقائياً في الحفظ نفسه؟ عندها لا يُعرَض معالجها.
     ''' </summary>
-    Private Shared Function OrderWorkflowAutoReady(ByVal results As List(Of SilaProvisionResult)) As Boolean
+    Private Shared Function OrderWorkflowAutoReady(ByVal results As List(Of VelratoProvisionResult)) As Boolean
         If results Is Nothing Then Return False
         ' The first UseOrderWorkflow result decides. If there is no such result, the answer is
         ' False and the wizard may be offered.

@@ -53,7 +53,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
 
     ''' <summary>The checks every journal voucher passes. When all else is in
     ''' order, lines that do not balance are refused too.</summary>
-    Private Sub CheckJournal(doc As SilaDeskDocument, book As SilaSnapBook, check As VelratoDeskCheck)
+    Private Sub CheckJournal(doc As SilaDeskDocument, book As SilaSnapBook, check As SilaDeskCheck)
         If doc.JournalLines.Count < 2 Then check.Refusals.Add(JournalMinLinesLine)
         If doc.Note.Length = 0 Then check.Refusals.Add(JournalNoteLine)
         If book.JournalCurrencyId > 0 AndAlso doc.CurrencyId <> book.JournalCurrencyId Then check.Refusals.Add(CurrencyLine)
@@ -164,7 +164,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     End Function
 
     ''' <summary>The checks of a currency deal.</summary>
-    Private Sub CheckCurrency(doc As SilaDeskDocument, book As SilaSnapBook, check As VelratoDeskCheck)
+    Private Sub CheckCurrency(doc As SilaDeskDocument, book As SilaSnapBook, check As SilaDeskCheck)
         Dim sale = (doc.Mode = SilaDeskMode.CurrencySale)
         ' Only side-1 accounts of the book count as the foreign account. An id that is set but not
         ' among them is refused as a missing right.
@@ -259,7 +259,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' <summary>The checks for a voucher — the shared journal ones plus the
     ''' header account and the nature rule: the header account too is held to its
     ''' side, by its two-sided total.</summary>
-    Private Sub CheckVoucher(doc As SilaDeskDocument, book As SilaSnapBook, check As VelratoDeskCheck)
+    Private Sub CheckVoucher(doc As SilaDeskDocument, book As SilaSnapBook, check As SilaDeskCheck)
         If doc.HeaderAccountId <= 0 Then
             check.Refusals.Add(HeaderAccountLine)
         ElseIf book.EsalParentMa > 0 AndAlso doc.HeaderAccountId <> book.EsalParentMa Then
@@ -322,7 +322,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
     ''' <summary>The checks every manual stock-count voucher passes — service
     ''' goods hold no stock to count, and counted quantities are never
     ''' negative.</summary>
-    Private Sub CheckJard(doc As SilaDeskDocument, book As SilaSnapBook, check As VelratoDeskCheck)
+    Private Sub CheckJard(doc As SilaDeskDocument, book As SilaSnapBook, check As SilaDeskCheck)
         ' The store must be one of the book's stores, and it must be the book's own store when the
         ' book fixes one.
         If doc.StoreId <= 0 OrElse StoresFor(book).All(Function(s) s.Id <> doc.StoreId) _
@@ -347,7 +347,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
         RemoveDuplicates(check.Refusals)
     End Sub
 
-    Private Sub CheckCount(doc As SilaDeskDocument, book As SilaSnapBook, check As VelratoDeskCheck)
+    Private Sub CheckCount(doc As SilaDeskDocument, book As SilaSnapBook, check As SilaDeskCheck)
         If doc.StoreId <= 0 OrElse StoresFor(book).All(Function(s) s.Id <> doc.StoreId) _
                OrElse (book.StoreId > 0 AndAlso doc.StoreId <> book.StoreId) Then check.Refusals.Add(StoreLine)
         Dim counted = 0

@@ -128,7 +128,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
                         ' Journal rows reuse the invoice columns: Price holds the debit, Total
                         ' holds the credit, and UnitName holds the row note. A zero side is left
                         ' blank.
-                        details.Lines.Add(New VelratoDeskDetailLine With {.Name = AccountName(Convert.ToInt64(ParseDecimal(row("account_id")))),
+                        details.Lines.Add(New SilaDeskDetailLine With {.Name = AccountName(Convert.ToInt64(ParseDecimal(row("account_id")))),
                                                                         .Price = If(debit > 0D, FormatMoney(debit), String.Empty),
                                                                         .Total = If(credit > 0D, FormatMoney(credit), String.Empty),
                                                                         .Quantity = String.Empty,
@@ -185,7 +185,7 @@ Partial Public NotInheritable Class VelratoOfflineDeskController
                     If serials IsNot Nothing AndAlso serials.Count > 0 Then
                         name = name & " (" & String.Join("، ", serials.Select(Function(token) CStr(token))) & ")"
                     End If
-                    Dim line As New VelratoDeskDetailLine With {.Name = name, .UnitName = unitName,
+                    Dim line As New SilaDeskDetailLine With {.Name = name, .UnitName = unitName,
                                                               .Quantity = ParseDecimal(row("quantity")).ToString("0.###", CultureInfo.InvariantCulture)}
                     If row("price") IsNot Nothing Then
                         Dim price As Decimal = ParseDecimal(row("price"))
