@@ -10,7 +10,7 @@ Public Class VelratoAiChatMessage
     Public Property Text As String = ""
 
     ''' <summary>فقط عند Role=Assistant، متى الجواب طلب تنفيذ أداة.</summary>
-    Public Property ToolCalls As New List(Of VelratoAiToolCall)
+    Public Property ToolCalls As New List(Of SilaAiToolCall)
 
     ''' <summary>فقط عند Role=Tool، لربط النتيجة باستدعاء سابق.</summary>
     Public Property ToolCallId As String = ""

@@ -6,7 +6,7 @@ Public Class VelratoAiChatResult
     Public Property Succeeded As Boolean
     Public Property ErrorText As String = ""
     Public Property Text As String = ""
-    Public Property ToolCalls As New List(Of VelratoAiToolCall)
+    Public Property ToolCalls As New List(Of SilaAiToolCall)
     Public Property StopReason As String = ""
     Public Property ModelUsed As String = ""
     Public Property InputTokens As Long

@@ -542,7 +542,7 @@ Public NotInheritable Class VelratoAiEngine
         messages.Add(New JObject(New JProperty("role", "user"), New JProperty("content", BuildUserContent(userText, attachments))))
 
         Dim partialWriter = New PartialWriter(ledger)
-        Dim toolCalls As New List(Of VelratoAiToolCall)(), documents As New List(Of SilaTelegramDocumentAttachment)()
+        Dim toolCalls As New List(Of SilaAiToolCall)(), documents As New List(Of SilaTelegramDocumentAttachment)()
         Dim seenCalls As New HashSet(Of String)(StringComparer.Ordinal)
         Dim inTokens As Long = 0, outTokens As Long = 0, cost As Decimal = 0
         Dim representation = "", sqlText = ""
@@ -658,7 +658,7 @@ Public NotInheritable Class VelratoAiEngine
                     Dim toolName = If(use.Value(Of String)("name"), "")
                     Dim input = TryCast(use("input"), JObject)
                     Dim args = If(input Is Nothing, "{}", input.ToString(Formatting.None))
-                    Dim toolCall = New VelratoAiToolCall With {.Id = use.Value(Of String)("id"), .Name = toolName, .ArgumentsJson = args}
+                    Dim toolCall = New SilaAiToolCall With {.Id = use.Value(Of String)("id"), .Name = toolName, .ArgumentsJson = args}
                     toolCalls.Add(toolCall)
                     ledger.Progress(SilaAgentCommitments.ProgressLabelFor(toolName, args))
 
@@ -780,11 +780,11 @@ Public NotInheritable Class VelratoAiEngine
                 Dim documentResult = VelratoAiDocumentTools.HandleAction(chatId, session, action)
                 Dim documentFact = documentLedger.RecordAction(action, documentLabel, documentResult)
                 Dim documentMemory = SilaAiMemory.Load(chatId, session)
-                Dim documentCall = New VelratoAiToolCall With {
+                Dim documentCall = New SilaAiToolCall With {
                     .Id = "action_1",
                     .Name = "button_action",
                     .ArgumentsJson = New JObject(New JProperty("button", documentLabel)).ToString(Formatting.None)}
-                SilaAiMemory.SaveTurn(chatId, session, documentMemory, "اخترت: «" & documentLabel & "»", New List(Of VelratoAiToolCall) From {documentCall}, New List(Of String) From {documentFact.Compact}, Nothing, VelratoAgentRuntime.PlainTextKeepingLines(If(documentResult.MessageText, "")), If(logContext Is Nothing, "", logContext.RequestId), 0, 0, 0D, documentWatch.ElapsedMilliseconds, "silaai_action_" & documentFact.State, "")
+                SilaAiMemory.SaveTurn(chatId, session, documentMemory, "اخترت: «" & documentLabel & "»", New List(Of SilaAiToolCall) From {documentCall}, New List(Of String) From {documentFact.Compact}, Nothing, VelratoAgentRuntime.PlainTextKeepingLines(If(documentResult.MessageText, "")), If(logContext Is Nothing, "", logContext.RequestId), 0, 0, 0D, documentWatch.ElapsedMilliseconds, "silaai_action_" & documentFact.State, "")
                 Return documentResult
             End If
 
@@ -817,11 +817,11 @@ Public NotInheritable Class VelratoAiEngine
             Dim fact = ledger.RecordAction(action, shown, result)
             Dim reply = VelratoAgentRuntime.PlainTextKeepingLines(If(result.MessageText, ""))
             Dim turnMemory = SilaAiMemory.Load(chatId, session)
-            Dim buttonCall = New VelratoAiToolCall With {
+            Dim buttonCall = New SilaAiToolCall With {
                 .Id = "action_1",
                 .Name = "button_action",
                 .ArgumentsJson = New JObject(New JProperty("button", shown)).ToString(Formatting.None)}
-            SilaAiMemory.SaveTurn(chatId, session, turnMemory, "اخترت: «" & shown & "»", New List(Of VelratoAiToolCall) From {buttonCall}, New List(Of String) From {fact.Compact}, Nothing, reply, If(logContext Is Nothing, "", logContext.RequestId), 0, 0, 0D, sw.ElapsedMilliseconds, "silaai_action_" & fact.State, "")
+            SilaAiMemory.SaveTurn(chatId, session, turnMemory, "اخترت: «" & shown & "»", New List(Of SilaAiToolCall) From {buttonCall}, New List(Of String) From {fact.Compact}, Nothing, reply, If(logContext Is Nothing, "", logContext.RequestId), 0, 0, 0D, sw.ElapsedMilliseconds, "silaai_action_" & fact.State, "")
             Return result
         Finally
             _active.Value = previous
