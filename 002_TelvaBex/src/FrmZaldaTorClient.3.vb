@@ -28,7 +28,7 @@ Partial Public Class FrmZaldaTorClient
     ''' </summary>
     Private ReadOnly _uploadLedger As New SupportUploadRequestLedger(
         IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "TelvaBex", "SupportUploadLedger"))
-    Private ReadOnly _voiceRecorder As New VelratoWaveRecorder(New VelratoMciCommandExecutor(), Nothing, Nothing)
+    Private ReadOnly _voiceRecorder As New VelratoWaveRecorder(New SilaMciCommandExecutor(), Nothing, Nothing)
     Private ReadOnly _voicePlayerFactory As New ZaldaTorVoicePlayerFactory()
     Private ReadOnly _voiceCoordinator As New SupportVoiceRecordingCoordinator()
     ''' <summary>

@@ -5,7 +5,7 @@ Imports ZaldaTor.Core
 Public Class FrmZaldaTorVoicePlayer
     Private ReadOnly _temporaryPath As String
     Private ReadOnly _duration As TimeSpan
-    Private ReadOnly _player As New VelratoWavePlayer(New VelratoMciCommandExecutor())
+    Private ReadOnly _player As New SilaWavePlayer(New SilaMciCommandExecutor())
     Private ReadOnly _timer As New Timer With {.Interval = 150}
     Private ReadOnly _autoPlay As Boolean
     Private _monitor As SupportVoicePlaybackMonitor
