@@ -239,7 +239,7 @@ Partial Public Class FrmFatora
         Private _appliedVersion As Integer
         Private _stage As String
         Private _stageTotal As Integer = -1
-        Private _window As FrmSilaProgress
+        Private _window As FrmVelratoProgress
 
         Public Sub New(owner As Form, defaultStage As String)
             _owner = owner
@@ -283,7 +283,7 @@ Partial Public Class FrmFatora
                 ' remains visible for the rest of the valuation and is closed in
                 ' Dispose after the worker reaches its caller.
                 If _clock.ElapsedMilliseconds < 500 OrElse _owner Is Nothing OrElse _owner.IsDisposed OrElse Not _owner.IsHandleCreated Then Return
-                _window = New FrmSilaProgress
+                _window = New FrmVelratoProgress
                 _window.StartPosition = FormStartPosition.Manual
                 _window.Location = SilaBusyIndicator.CenteredLocation(_owner, _window.Size)
                 ' A centered indicator and progress window overlapped on larger

@@ -12,7 +12,7 @@ Partial Class FrmFinalReport
     Friend WithEvents ToDate As DevExpress.XtraEditors.DateEdit
     Friend WithEvents PageMotajara As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents GridControl1 As DevExpress.XtraGrid.GridControl
-    Friend WithEvents TradingSides As TelvaBex.UcVelratoFinalAccountSides
+    Friend WithEvents TradingSides As TelvaBex.UcSilaFinalAccountSides
     Friend WithEvents GridView1 As DevExpress.XtraGrid.Views.Grid.GridView
     Friend WithEvents G_MotajaraMa As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents G_MotajaraMaAlbayan As DevExpress.XtraGrid.Columns.GridColumn
@@ -20,7 +20,7 @@ Partial Class FrmFinalReport
     Friend WithEvents G_MotajaraDaAlbayan As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents PageArbah As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents GridControl2 As DevExpress.XtraGrid.GridControl
-    Friend WithEvents IncomeSides As TelvaBex.UcVelratoFinalAccountSides
+    Friend WithEvents IncomeSides As TelvaBex.UcSilaFinalAccountSides
     Friend WithEvents GridView2 As DevExpress.XtraGrid.Views.Grid.GridView
     Friend WithEvents G_ArbahMa As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents G_ArbahMaAlbayan As DevExpress.XtraGrid.Columns.GridColumn
@@ -28,7 +28,7 @@ Partial Class FrmFinalReport
     Friend WithEvents G_ArbahDaAlbayan As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents PageMezania As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents GridControl3 As DevExpress.XtraGrid.GridControl
-    Friend WithEvents BalanceSides As TelvaBex.UcVelratoFinalAccountSides
+    Friend WithEvents BalanceSides As TelvaBex.UcSilaFinalAccountSides
     Friend WithEvents GridView3 As DevExpress.XtraGrid.Views.Grid.GridView
     Friend WithEvents G_MezaniaMa As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents G_MezaniaMaAlbayan As DevExpress.XtraGrid.Columns.GridColumn
@@ -49,7 +49,7 @@ Partial Class FrmFinalReport
     Friend WithEvents LabelControl27 As DevExpress.XtraEditors.LabelControl
     Friend WithEvents PageTashgeel As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents GridControl4 As DevExpress.XtraGrid.GridControl
-    Friend WithEvents OperatingSides As TelvaBex.UcVelratoFinalAccountSides
+    Friend WithEvents OperatingSides As TelvaBex.UcSilaFinalAccountSides
     Friend WithEvents GridView4 As DevExpress.XtraGrid.Views.Grid.GridView
     Friend WithEvents colTashgelTreeID As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents G_TashgeelMa As DevExpress.XtraGrid.Columns.GridColumn

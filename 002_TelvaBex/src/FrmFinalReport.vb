@@ -12,7 +12,7 @@ Partial Public Class FrmFinalReport
     Friend WithEvents G_TashgeelDaAlbayan As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents PageMolakhesAldakhl As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents GridControl5 As DevExpress.XtraGrid.GridControl
-    Friend WithEvents SummarySides As UcVelratoFinalAccountSides
+    Friend WithEvents SummarySides As UcSilaFinalAccountSides
     Friend WithEvents GridView5 As DevExpress.XtraGrid.Views.Grid.GridView
     Friend WithEvents colAldakhlTreeID As DevExpress.XtraGrid.Columns.GridColumn
     Friend WithEvents GridColumn3 As DevExpress.XtraGrid.Columns.GridColumn

@@ -123,7 +123,7 @@ Partial Public Class FrmMain
     Private ReadOnly _returnedDocumentsGate As System.Threading.SemaphoreSlim
     Private _religiousRuntime As VelratoReligiousRuntimeService
     Private _religiousRuntimeVersion As Integer
-    Private _religiousToast As FrmSilaReligiousToast
+    Private _religiousToast As FrmVelratoReligiousToast
     Private _reminderTimer As System.Windows.Forms.Timer
     Private _reminderToast As FrmSilaReminderToast
     Private _reminderRunning As Boolean

@@ -29,7 +29,7 @@ Partial Class FrmWorkspaceForeignCurrency
     Private Sub InitializeComponent()
         Dim resources As ComponentModel.ComponentResourceManager = New ComponentModel.ComponentResourceManager(GetType(FrmWorkspaceForeignCurrency))
         Me.workspaceRibbonSurface = New TelvaBex.UcSilaWorkspaceRibbonSurface()
-        Me.moduleDashboard = New TelvaBex.UcSilaWorkspaceApplicationDashboardV3()
+        Me.moduleDashboard = New TelvaBex.UcVelratoWorkspaceApplicationDashboardV3()
         Me.viewTabs = New DevExpress.XtraTab.XtraTabControl()
         Me.pageMyWork = New DevExpress.XtraTab.XtraTabPage()
         Me.myWork = New TelvaBex.UcWorkspaceMyWork()
@@ -134,7 +134,7 @@ Partial Class FrmWorkspaceForeignCurrency
 
     End Sub
     Friend WithEvents workspaceRibbonSurface As UcSilaWorkspaceRibbonSurface
-    Friend WithEvents moduleDashboard As UcSilaWorkspaceApplicationDashboardV3
+    Friend WithEvents moduleDashboard As UcVelratoWorkspaceApplicationDashboardV3
     Friend WithEvents viewTabs As XtraTabControl
     Friend WithEvents pageMyWork As XtraTabPage
     Friend WithEvents myWork As UcWorkspaceMyWork

@@ -20,7 +20,7 @@ Partial Class FrmWorkspaceModuleHub
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(FrmWorkspaceModuleHub))
-        workspaceRibbonSurface = New UcVelratoWorkspaceRibbonSurface()
+        workspaceRibbonSurface = New UcSilaWorkspaceRibbonSurface()
         moduleDashboard = New UcVelratoWorkspaceApplicationDashboardV3()
         viewTabs = New DevExpress.XtraTab.XtraTabControl()
         pageMyWork = New DevExpress.XtraTab.XtraTabPage()
@@ -125,7 +125,7 @@ Partial Class FrmWorkspaceModuleHub
         ResumeLayout(False)
     End Sub
 
-    Friend WithEvents workspaceRibbonSurface As UcVelratoWorkspaceRibbonSurface
+    Friend WithEvents workspaceRibbonSurface As UcSilaWorkspaceRibbonSurface
     Friend WithEvents moduleDashboard As UcVelratoWorkspaceApplicationDashboardV3
     Friend WithEvents viewTabs As DevExpress.XtraTab.XtraTabControl
     Friend WithEvents pageMyWork As DevExpress.XtraTab.XtraTabPage

@@ -29,17 +29,17 @@ Partial Class UcWorkspaceInventoryDashboard
         Dim ColumnDefinition6 As DevExpress.XtraLayout.ColumnDefinition = New DevExpress.XtraLayout.ColumnDefinition()
         Dim RowDefinition1 As DevExpress.XtraLayout.RowDefinition = New DevExpress.XtraLayout.RowDefinition()
         Me.pnlFilters = New DevExpress.XtraEditors.PanelControl()
-        Me.workspaceFilterBar = New TelvaBex.UcVelratoWorkspaceFilterBar()
+        Me.workspaceFilterBar = New TelvaBex.UcSilaWorkspaceFilterBar()
         Me.pnlError = New DevExpress.XtraEditors.PanelControl()
         Me.lblError = New DevExpress.XtraEditors.LabelControl()
         Me.btnRetry = New DevExpress.XtraEditors.SimpleButton()
         Me.kpiTable = New DevExpress.XtraLayout.LayoutControl()
-        Me.pnlMetric1 = New TelvaBex.UcVelratoWorkspaceMetricCard()
-        Me.pnlMetric2 = New TelvaBex.UcVelratoWorkspaceMetricCard()
-        Me.pnlMetric3 = New TelvaBex.UcVelratoWorkspaceMetricCard()
-        Me.pnlMetric4 = New TelvaBex.UcVelratoWorkspaceMetricCard()
-        Me.pnlMetric5 = New TelvaBex.UcVelratoWorkspaceMetricCard()
-        Me.pnlMetric6 = New TelvaBex.UcVelratoWorkspaceMetricCard()
+        Me.pnlMetric1 = New TelvaBex.UcSilaWorkspaceMetricCard()
+        Me.pnlMetric2 = New TelvaBex.UcSilaWorkspaceMetricCard()
+        Me.pnlMetric3 = New TelvaBex.UcSilaWorkspaceMetricCard()
+        Me.pnlMetric4 = New TelvaBex.UcSilaWorkspaceMetricCard()
+        Me.pnlMetric5 = New TelvaBex.UcSilaWorkspaceMetricCard()
+        Me.pnlMetric6 = New TelvaBex.UcSilaWorkspaceMetricCard()
         Me.kpiRoot = New DevExpress.XtraLayout.LayoutControlGroup()
         Me.kpiFlowGroup = New DevExpress.XtraLayout.LayoutControlGroup()
         Me.layoutMetric1 = New DevExpress.XtraLayout.LayoutControlItem()
@@ -1021,17 +1021,17 @@ Partial Class UcWorkspaceInventoryDashboard
     End Sub
 
     Friend WithEvents pnlFilters As DevExpress.XtraEditors.PanelControl
-    Friend WithEvents workspaceFilterBar As UcVelratoWorkspaceFilterBar
+    Friend WithEvents workspaceFilterBar As UcSilaWorkspaceFilterBar
     Friend WithEvents pnlError As DevExpress.XtraEditors.PanelControl
     Friend WithEvents lblError As DevExpress.XtraEditors.LabelControl
     Friend WithEvents btnRetry As DevExpress.XtraEditors.SimpleButton
     Friend WithEvents kpiTable As DevExpress.XtraLayout.LayoutControl
-    Friend WithEvents pnlMetric1 As UcVelratoWorkspaceMetricCard
-    Friend WithEvents pnlMetric2 As UcVelratoWorkspaceMetricCard
-    Friend WithEvents pnlMetric3 As UcVelratoWorkspaceMetricCard
-    Friend WithEvents pnlMetric4 As UcVelratoWorkspaceMetricCard
-    Friend WithEvents pnlMetric5 As UcVelratoWorkspaceMetricCard
-    Friend WithEvents pnlMetric6 As UcVelratoWorkspaceMetricCard
+    Friend WithEvents pnlMetric1 As UcSilaWorkspaceMetricCard
+    Friend WithEvents pnlMetric2 As UcSilaWorkspaceMetricCard
+    Friend WithEvents pnlMetric3 As UcSilaWorkspaceMetricCard
+    Friend WithEvents pnlMetric4 As UcSilaWorkspaceMetricCard
+    Friend WithEvents pnlMetric5 As UcSilaWorkspaceMetricCard
+    Friend WithEvents pnlMetric6 As UcSilaWorkspaceMetricCard
     Friend WithEvents kpiRoot As DevExpress.XtraLayout.LayoutControlGroup
     Friend WithEvents kpiFlowGroup As DevExpress.XtraLayout.LayoutControlGroup
     Friend WithEvents layoutMetric1 As DevExpress.XtraLayout.LayoutControlItem

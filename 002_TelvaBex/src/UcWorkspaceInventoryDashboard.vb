@@ -130,7 +130,7 @@ Public Class UcWorkspaceInventoryDashboard
         lblActiveDrilldown.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetAccentTextColor(surfaceColor, VelratoWorkspaceThemeHelper.PrimaryColor)
 
         VelratoWorkspaceThemeHelper.ApplyChart(chartInventory)
-        Dim metricCards() As UcVelratoWorkspaceMetricCard = {pnlMetric1, pnlMetric2, pnlMetric3, pnlMetric4, pnlMetric5, pnlMetric6}
+        Dim metricCards() As UcSilaWorkspaceMetricCard = {pnlMetric1, pnlMetric2, pnlMetric3, pnlMetric4, pnlMetric5, pnlMetric6}
         For Each metricCard In metricCards
             metricCard.ApplyWorkspaceTheme()
         Next
@@ -245,7 +245,7 @@ Public Class UcWorkspaceInventoryDashboard
         HideFirstLoadPresentation()
         workspaceFilterBar.SetDataAccessEnabled(True, Nothing)
 
-        Dim metricCards() As UcVelratoWorkspaceMetricCard = {pnlMetric1, pnlMetric2, pnlMetric3, pnlMetric4, pnlMetric5, pnlMetric6}
+        Dim metricCards() As UcSilaWorkspaceMetricCard = {pnlMetric1, pnlMetric2, pnlMetric3, pnlMetric4, pnlMetric5, pnlMetric6}
         Dim metricLayoutItems() As LayoutControlItem = {layoutMetric1, layoutMetric2, layoutMetric3, layoutMetric4, layoutMetric5, layoutMetric6}
         Dim metrics = If(snapshot.Metrics, New List(Of VelratoWorkspaceMetric)())
         For index = 0 To metricCards.Length - 1
@@ -402,7 +402,7 @@ Public Class UcWorkspaceInventoryDashboard
 
             ' When access is denied, the cards stay visible as unavailable instead of
             ' disappearing, and the grids and series are emptied.
-            Dim cards() As UcVelratoWorkspaceMetricCard = {pnlMetric1, pnlMetric2, pnlMetric3, pnlMetric4, pnlMetric5, pnlMetric6}
+            Dim cards() As UcSilaWorkspaceMetricCard = {pnlMetric1, pnlMetric2, pnlMetric3, pnlMetric4, pnlMetric5, pnlMetric6}
             For Each card In cards
                 card.BindUnavailable(Nothing)
                 card.Visible = True

@@ -2,7 +2,7 @@ Partial Class UcWorkspaceTransactionDashboard
     Inherits DevExpress.XtraEditors.XtraUserControl
 
     Protected Friend WithEvents pnlFilters As DevExpress.XtraEditors.PanelControl
-    Protected Friend WithEvents workspaceFilterBar As UcVelratoWorkspaceFilterBar
+    Protected Friend WithEvents workspaceFilterBar As UcSilaWorkspaceFilterBar
     Protected Friend WithEvents pnlDrilldown As DevExpress.XtraEditors.PanelControl
     Protected Friend WithEvents btnClearDrilldown As DevExpress.XtraEditors.SimpleButton
     Protected Friend WithEvents lblActiveDrilldown As DevExpress.XtraEditors.LabelControl
@@ -10,12 +10,12 @@ Partial Class UcWorkspaceTransactionDashboard
     Protected Friend WithEvents lblError As DevExpress.XtraEditors.LabelControl
     Protected Friend WithEvents btnErrorRetry As DevExpress.XtraEditors.SimpleButton
     Protected Friend WithEvents kpiTable As DevExpress.XtraLayout.LayoutControl
-    Protected Friend WithEvents pnlMetric1 As UcVelratoWorkspaceMetricCard
-    Protected Friend WithEvents pnlMetric2 As UcVelratoWorkspaceMetricCard
-    Protected Friend WithEvents pnlMetric3 As UcVelratoWorkspaceMetricCard
-    Protected Friend WithEvents pnlMetric4 As UcVelratoWorkspaceMetricCard
-    Protected Friend WithEvents pnlMetric5 As UcVelratoWorkspaceMetricCard
-    Protected Friend WithEvents pnlMetric6 As UcVelratoWorkspaceMetricCard
+    Protected Friend WithEvents pnlMetric1 As UcSilaWorkspaceMetricCard
+    Protected Friend WithEvents pnlMetric2 As UcSilaWorkspaceMetricCard
+    Protected Friend WithEvents pnlMetric3 As UcSilaWorkspaceMetricCard
+    Protected Friend WithEvents pnlMetric4 As UcSilaWorkspaceMetricCard
+    Protected Friend WithEvents pnlMetric5 As UcSilaWorkspaceMetricCard
+    Protected Friend WithEvents pnlMetric6 As UcSilaWorkspaceMetricCard
     Protected Friend WithEvents kpiRoot As DevExpress.XtraLayout.LayoutControlGroup
     Protected Friend WithEvents kpiFlowGroup As DevExpress.XtraLayout.LayoutControlGroup
     Protected Friend WithEvents layoutMetric1 As DevExpress.XtraLayout.LayoutControlItem

@@ -123,8 +123,8 @@ Partial Public Class UcWorkspaceTransactionDashboard
         RaiseEvent DrilldownChanged()
     End Sub
 
-    Private Function GetMetricCards() As UcVelratoWorkspaceMetricCard()
-        Return New UcVelratoWorkspaceMetricCard() {pnlMetric1, pnlMetric2, pnlMetric3, pnlMetric4, pnlMetric5, pnlMetric6}
+    Private Function GetMetricCards() As UcSilaWorkspaceMetricCard()
+        Return New UcSilaWorkspaceMetricCard() {pnlMetric1, pnlMetric2, pnlMetric3, pnlMetric4, pnlMetric5, pnlMetric6}
     End Function
 
     Private Function GetMetricLayoutItems() As DevExpress.XtraLayout.LayoutControlItem()

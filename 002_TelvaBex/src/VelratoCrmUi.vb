@@ -96,8 +96,8 @@ Public NotInheritable Class VelratoCrmUi
 
     Public Shared Sub ApplyTheme(root As Control)
         If root Is Nothing OrElse root.IsDisposed Then Return
-        If TypeOf root Is UcVelratoWorkspaceMetricCard Then
-            Dim card = CType(root, UcVelratoWorkspaceMetricCard) : card.ApplyWorkspaceTheme() : card.AccentColor = VelratoWorkspaceThemeHelper.PrimaryColor : Return
+        If TypeOf root Is UcSilaWorkspaceMetricCard Then
+            Dim card = CType(root, UcSilaWorkspaceMetricCard) : card.ApplyWorkspaceTheme() : card.AccentColor = VelratoWorkspaceThemeHelper.PrimaryColor : Return
         ElseIf TypeOf root Is SimpleButton Then
             ApplyButton(CType(root, SimpleButton))
         ElseIf TypeOf root Is GridControl Then
