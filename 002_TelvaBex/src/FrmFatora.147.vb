@@ -16,7 +16,7 @@ Partial Public Class FrmFatora
         ' These are read before any Task.Run, so the background lambdas use only these locals.
         Dim connString = OBJ.SQLconn.ConnectionString
         Dim branchScopeCondition = SilaBranchScope.BookCondition("BranchID")
-        Dim currentBillingPolicy = SilaOrderBillingPolicy.FromFulfilled
+        Dim currentBillingPolicy = VelratoOrderBillingPolicy.FromFulfilled
         Dim sourceDocType As Integer
         Dim currentLinkStopStockAccounting As Boolean
         Dim targetDocType As Integer
@@ -38,7 +38,7 @@ Partial Public Class FrmFatora
         If Not SilaOrderWorkflowChain.IsOrderType(sourceDocType) Then Return False
 
         Dim basis = SilaOrderBillBasis.Auto
-        If currentBillingPolicy = SilaOrderBillingPolicy.Both Then
+        If currentBillingPolicy = VelratoOrderBillingPolicy.Both Then
             Using picker As New FrmMessageList()
                 picker.Text = "إنشاء فاتورة"
                 picker.lbl_text.Text = "على أي أساس تُنشأ الفاتورة؟"
@@ -189,7 +189,7 @@ Partial Public Class FrmFatora
         _orderWfVarianceReason = ""
         ' الفرق خارج التفاوت لا يُلغي الاعتماد بصمت: يُعرض للمعتمد ليقبله بسبب، أو يُعلَّق المستند، أو يُلغى الاعتماد.
         If Not OrderWfActive() OrElse OrderWfDocument <= 0 OrElse
-           _orderWfSnapshot.Role <> SilaOrderStripRole.Target Then Return OrderWfApproveGate.Proceed
+           _orderWfSnapshot.Role <> VelratoOrderStripRole.Target Then Return OrderWfApproveGate.Proceed
         Dim connString = OBJ.SQLconn.ConnectionString
         Dim sheetName = OrderWfSheet
         Dim documentId = OrderWfDocument
@@ -254,10 +254,10 @@ Partial Public Class FrmFatora
             ' The decision uses the permission checked here on the UI thread, not the one read
             ' inside the background evaluation.
             Select Case SilaPurchaseMatchService.Decide(evaluation, acceptForm.Reason, canAcceptVariance)
-                Case SilaPurchaseVarianceDecision.ApproveAndRecord
+                Case VelratoPurchaseVarianceDecision.Accept
                     _orderWfVarianceReason = acceptForm.Reason
                     Return OrderWfApproveGate.Proceed
-                Case SilaPurchaseVarianceDecision.Hold
+                Case VelratoPurchaseVarianceDecision.Deny
                     ' Hold is honoured only when a line exceeds tolerance. Without an exceed,
                     ' choosing hold cancels the approval.
                     If Not hasExceed Then Return OrderWfApproveGate.Cancel

@@ -118,7 +118,7 @@ Partial Public NotInheritable Class SilaWebRequests
                                               Optional targetKind As Integer = 0) As DocTarget
         Dim sheetId = Id(body, "sheet_id", "sheet_id", True)
         Dim documentId = Id(body, "document_id", "document_id", True)
-        Dim rows = SilaStoreRepository.Table(c, tx,
+        Dim rows = VelratoStoreRepository.Table(c, tx,
             "SELECT TOP(1) f.*,s.DocumentType AS FormType " &
             "FROM dbo.TblFatora f JOIN dbo.TblSheet s ON s.SheetID=f.DocumentType " &
             "WHERE f.FatoraID=@d AND f.DocumentType=@s AND ISNULL(f.Del,0)<>1 " &
@@ -323,7 +323,7 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim settings = SilaOrderWorkflowSettings.ReadBook(c, tx, source.SheetID)
         ' Under the Both billing policy the client must choose received or ordered. Auto is
         ' refused here.
-        If targetKind = SilaDocumentLinkKind.Bill AndAlso settings.BillingPolicy = SilaOrderBillingPolicy.Both AndAlso basis = SilaOrderBillBasis.Auto Then Throw New SilaWebRejection("WEB_ORDER_BASIS_REQUIRED", "basis")
+        If targetKind = SilaDocumentLinkKind.Bill AndAlso settings.BillingPolicy = VelratoOrderBillingPolicy.Both AndAlso basis = SilaOrderBillBasis.Auto Then Throw New SilaWebRejection("WEB_ORDER_BASIS_REQUIRED", "basis")
         Dim sourceState = CInt(NumberOf(source.Header, "OrderState"))
         ' A waiting document is rejected before its state is read. After that, only state 1
         ' passes: 2 is closed, 3 is cancelled, and anything else is not confirmed.

@@ -291,13 +291,13 @@ Partial Public NotInheritable Class SilaWebRequests
         Dim evaluation As SilaPurchaseMatchResult = SilaPurchaseMatchService.Evaluate(c, tx, doc.Value.DocType, doc.Value.FatoraID, Nothing)
         Dim canAccept As Boolean = overdeliverInvoice(SilaOrderWorkflowHost.PermissionKey(2, "varianceaccept"))
         Select Case SilaPurchaseMatchService.Decide(evaluation, reason, canAccept)
-            Case SilaPurchaseVarianceDecision.ReasonRequired
+            Case VelratoPurchaseVarianceDecision.ReasonRequired
                 Throw New SilaWebRejection("WEB_PURCHASE_VARIANCE_REASON_REQUIRED", "variance_reason")
-            Case SilaPurchaseVarianceDecision.Hold
+            Case VelratoPurchaseVarianceDecision.Deny
                 ' The held outcome carries NoSideEffects, so OrderWorkflowAfterCommand returns at
                 ' once for it and the awaiting flag set here stays in place.
                 SilaPurchaseMatchService.SetAwaiting(c, tx, doc.Value.DocType, doc.Value.FatoraID, True, user.UserNo, reason & " (سيلا ويب)")
-                Dim documentNo As String = Convert.ToString(SilaStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(CONVERT(nvarchar(50),DocumentNo),N'') FROM dbo.TblFatora WHERE DocumentType=@s AND FatoraID=@d ORDER BY IDNumber", "@s", CObj(doc.Value.DocType), "@d", CObj(doc.Value.FatoraID)), Globalization.CultureInfo.InvariantCulture)
+                Dim documentNo As String = Convert.ToString(VelratoStoreRepository.Scalar(c, tx, "SELECT TOP(1) ISNULL(CONVERT(nvarchar(50),DocumentNo),N'') FROM dbo.TblFatora WHERE DocumentType=@s AND FatoraID=@d ORDER BY IDNumber", "@s", CObj(doc.Value.DocType), "@d", CObj(doc.Value.FatoraID)), Globalization.CultureInfo.InvariantCulture)
                 Return New Outcome() With {.SheetID = doc.Value.DocType,
                   .DocumentID = doc.Value.FatoraID, .DocumentNo = documentNo,
                   .Posted = False, .State = "done", .NoSideEffects = True,
@@ -342,7 +342,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 evaluation = SilaPurchaseMatchService.Evaluate(c, tx, result.SheetID, result.DocumentID, Nothing)
                 ' This throws before AfterTargetStateChanged and RecordAccepted run, so an
                 ' unpermitted variance records nothing.
-                If evaluation.Outcome = SilaPurchaseMatchOutcome.Evaluated AndAlso evaluation.NeedsAcceptance AndAlso Not overdeliverInvoice(SilaOrderWorkflowHost.PermissionKey(2, "varianceaccept")) Then
+                If evaluation.Outcome = VelratoPurchaseMatchOutcome.Evaluated AndAlso evaluation.NeedsAcceptance AndAlso Not overdeliverInvoice(SilaOrderWorkflowHost.PermissionKey(2, "varianceaccept")) Then
                     Throw New SilaWebRejection("WEB_PURCHASE_VARIANCE", "lines")
                 End If
             End If
@@ -350,7 +350,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' This runs for all four kinds, including cancel and delete, whenever the target has
         ' links.
         SilaOrderDocumentFactory.AfterTargetStateChanged(c, tx, result.SheetID, result.DocumentID, user.UserNo)
-        If evaluation IsNot Nothing AndAlso evaluation.Outcome = SilaPurchaseMatchOutcome.Evaluated _
+        If evaluation IsNot Nothing AndAlso evaluation.Outcome = VelratoPurchaseMatchOutcome.Evaluated _
             AndAlso evaluation.Variances.Count > 0 Then
             ' A web approve records the reason the operator typed, tagged
             ' " (سيلا ويب)".
@@ -358,7 +358,7 @@ Partial Public NotInheritable Class SilaWebRequests
             If kind = "invoice.approve" AndAlso evaluation.NeedsAcceptance AndAlso reason = String.Empty _
                 Then Throw New SilaWebRejection("WEB_PURCHASE_VARIANCE_REASON_REQUIRED", "variance_reason")
             Dim accepted As SilaPurchaseMatchResult = SilaPurchaseMatchService.RecordAccepted(c, tx, result.SheetID, result.DocumentID, evaluation.Variances, user.UserNo, overdeliverInvoice, If(reason = String.Empty, Nothing, reason & " (سيلا ويب)"))
-            If accepted.Outcome = SilaPurchaseMatchOutcome.PermissionDenied Then
+            If accepted.Outcome = VelratoPurchaseMatchOutcome.PermissionDenied Then
                 Throw New SilaWebRejection("WEB_PURCHASE_VARIANCE", "lines")
             End If
         End If

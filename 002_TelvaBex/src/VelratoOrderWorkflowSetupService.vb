@@ -59,13 +59,13 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
         Public Property GroupNo As Long
         Public Property GroupName As String = ""
         Public Property AlreadyGranted As Boolean
-        Public Property Role As VelratoOrderWorkflowGroupRole
+        Public Property Role As SilaOrderWorkflowGroupRole
         Public Property RoleCaption As String
             Get
                 Return VelratoOrderWorkflowRoleCatalog.Caption(Role)
             End Get
             Set(value As String)
-                Dim roles() As VelratoOrderWorkflowGroupRole = VelratoOrderWorkflowRoleCatalog.Choices
+                Dim roles() As SilaOrderWorkflowGroupRole = VelratoOrderWorkflowRoleCatalog.Choices
                 For index As Integer = 0 To roles.Length - 1
                     ' The caption is compared after trimming, using ordinal comparison. An unknown
                     ' caption or null leaves Role unchanged.
@@ -176,8 +176,8 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
             Dim groupName As String = Convert.ToString(group("GroupName"), CultureInfo.InvariantCulture).Trim
             If groupName = "" Then groupName = "المجموعة " & groupNo.ToString(CultureInfo.InvariantCulture)
             ' Groups that already hold the grant are never preselected. Group 1 defaults to the
-            ' Admin role, and all others to Custom.
-            plan.Groups.Add(New GroupPlan With {.GroupNo = groupNo, .GroupName = groupName, .AlreadyGranted = already, .Include = Not already AndAlso ToInt(group("Suggested")) <> 0, .Role = If(groupNo = 1L, VelratoOrderWorkflowGroupRole.Admin, VelratoOrderWorkflowGroupRole.Custom)})
+            ' Management role, and all others to None.
+            plan.Groups.Add(New GroupPlan With {.GroupNo = groupNo, .GroupName = groupName, .AlreadyGranted = already, .Include = Not already AndAlso ToInt(group("Suggested")) <> 0, .Role = If(groupNo = 1L, SilaOrderWorkflowGroupRole.Management, SilaOrderWorkflowGroupRole.None)})
         Next
         Return plan
     End Function
@@ -327,18 +327,18 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
         Next
         ' Give each selected group access to the workflow books its role uses.
         For Each group In plan.Groups.Where(Function(item) item.Include AndAlso item.GroupNo > 0L)
-            ' Runs after the marking loop, so books marked above are linked by role. Admin, Custom
+            ' Runs after the marking loop, so books marked above are linked by role. Management, None
             ' and any other role get all ten types. Permit and production books marked or cloned
             ' later are instead passed with every included group to MarkWorkflowBook or CloneBook.
             Dim allowedDocumentTypes As String
             Select Case group.Role
-                Case VelratoOrderWorkflowGroupRole.Sales
+                Case SilaOrderWorkflowGroupRole.Sales
                     allowedDocumentTypes = "5,17"
-                Case VelratoOrderWorkflowGroupRole.Purchases
+                Case SilaOrderWorkflowGroupRole.Purchases
                     allowedDocumentTypes = "13,18"
-                Case VelratoOrderWorkflowGroupRole.Storekeeper
+                Case SilaOrderWorkflowGroupRole.Storekeeper
                     allowedDocumentTypes = "15,16"
-                Case VelratoOrderWorkflowGroupRole.Accountant
+                Case SilaOrderWorkflowGroupRole.Accountant
                     allowedDocumentTypes = "1,2,3,4,17,18"
                 Case Else
                     allowedDocumentTypes = "1,2,3,4,5,13,15,16,17,18"
@@ -441,7 +441,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
             End If
         End If
         ' Storekeeper groups also get approval of the receipt and issue permits.
-        For Each storekeeper In plan.Groups.Where(Function(item) item.Include AndAlso item.GroupNo > 0L AndAlso item.Role = VelratoOrderWorkflowGroupRole.Storekeeper)
+        For Each storekeeper In plan.Groups.Where(Function(item) item.Include AndAlso item.GroupNo > 0L AndAlso item.Role = SilaOrderWorkflowGroupRole.Storekeeper)
             ' Runs after the column grants, so the role profile read inside sees them.
             GrantStorekeeperPermitApproval(connection, transaction, storekeeper, actor, result)
         Next
@@ -460,7 +460,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
             Return
         End If
         ' Any read failure yields Nothing, which is treated the same as a missing stamp.
-        Dim current As SilaPermissionV2Repository.VelratoRoleProfileLoadResult = TryReadRoleProfile(connection, transaction, group.GroupNo)
+        Dim current As SilaPermissionV2Repository.SilaRoleProfileLoadResult = TryReadRoleProfile(connection, transaction, group.GroupNo)
         If current Is Nothing OrElse current.NativeStamp Is Nothing Then
             ' Without a native profile stamp the role profile cannot be saved here.
             result.PermitApprovalPending.Add(group.GroupName) : Return
@@ -469,7 +469,7 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
         Dim inventoryGrants() As String = {"inventory.receipt", "inventory.issue"}
         Dim resources As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Dim grants As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-        Dim scopes As New Dictionary(Of String, VelratoPermissionDataScope)(StringComparer.OrdinalIgnoreCase)
+        Dim scopes As New Dictionary(Of String, SilaPermissionDataScope)(StringComparer.OrdinalIgnoreCase)
         Dim versions As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
         For Each resourceKey In inventoryGrants
             For Each definition In VelratoPermissionCatalog.ResourceDefinitions(resourceKey)
@@ -477,11 +477,11 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
                 If current.EditorAllowedKeys.Contains(definition.PermissionKey) Then grants.Add(definition.PermissionKey)
             Next
             grants.Add(resourceKey & ".approve")
-            Dim currentScope As VelratoPermissionDataScope
+            Dim currentScope As SilaPermissionDataScope
             ' Keys the group already has on these resources are kept, and only ".approve" is
             ' added. A missing scope falls back to All when the legacy show-all flag is set,
             ' otherwise to Own. A missing version becomes 0.
-            scopes(resourceKey) = If(current.Scopes.TryGetValue(resourceKey, currentScope), currentScope, If(current.LegacyShowAllForEditor, VelratoPermissionDataScope.All, VelratoPermissionDataScope.Own))
+            scopes(resourceKey) = If(current.Scopes.TryGetValue(resourceKey, currentScope), currentScope, If(current.LegacyShowAllForEditor, SilaPermissionDataScope.All, SilaPermissionDataScope.Own))
             Dim currentVersion As Integer
             versions(resourceKey) = If(current.ProfileVersions.TryGetValue(resourceKey, currentVersion), currentVersion, 0)
         Next
@@ -513,13 +513,13 @@ Public NotInheritable Class VelratoOrderWorkflowSetupService
             parameters.Add("@g") : parameters.Add(group.GroupNo)
             Exec(connection, transaction, "UPDATE dbo.TblSecurity SET " & String.Join(", ", assignments) & " WHERE GroupNo=@g", parameters.ToArray())
         End If
-        Dim modern As SilaPermissionV2Repository.VelratoRoleProfileLoadResult = TryReadRoleProfile(connection, transaction, group.GroupNo)
+        Dim modern As SilaPermissionV2Repository.SilaRoleProfileLoadResult = TryReadRoleProfile(connection, transaction, group.GroupNo)
         ' Approval is reported as granted only if both approve keys are present when the profile
         ' is read again after saving.
         If modern IsNot Nothing AndAlso modern.EditorAllowedKeys.Contains("inventory.receipt.approve") AndAlso modern.EditorAllowedKeys.Contains("inventory.issue.approve") Then result.PermitApprovalGranted.Add(group.GroupName) Else result.PermitApprovalPending.Add(group.GroupName)
     End Sub
 
-    Private Shared Function TryReadRoleProfile(connection As SqlConnection, transaction As SqlTransaction, groupNo As Long) As SilaPermissionV2Repository.VelratoRoleProfileLoadResult
+    Private Shared Function TryReadRoleProfile(connection As SqlConnection, transaction As SqlTransaction, groupNo As Long) As SilaPermissionV2Repository.SilaRoleProfileLoadResult
         Try
             Return SilaPermissionV2Repository.ReadRoleProfileNative(connection, transaction, groupNo)
         Catch ex As Exception
