@@ -146,6 +146,8 @@ namespace DevExpress.XtraGrid.Columns
     {
         public ColumnFilterInfo() { }
         public ColumnFilterInfo(string filterString) { FilterCriteria = DevExpress.Data.Filtering.CriteriaOperator.Parse(filterString); }
+        public ColumnFilterInfo(string filterString, string displayText) : this(filterString) { DisplayText = displayText; }
+        public string DisplayText { get; } = "";
         public ColumnFilterInfo(DevExpress.Data.Filtering.CriteriaOperator criteria) { FilterCriteria = criteria; }
         public DevExpress.Data.Filtering.CriteriaOperator FilterCriteria { get; }
         public string FilterString => DevExpress.Data.Filtering.CriteriaOperator.ToString(FilterCriteria);
