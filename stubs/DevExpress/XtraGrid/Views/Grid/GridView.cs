@@ -426,6 +426,10 @@ namespace DevExpress.XtraGrid.Views.Grid
         public IEnumerator GetEnumerator() => Sorted.Select(c => new GridColumnSortInfo(c, c.SortOrder)).GetEnumerator();
     }
 
+}
+
+namespace DevExpress.XtraGrid.Columns
+{
     public class GridColumnSortInfo
     {
         public GridColumnSortInfo(GridColumn column, ColumnSortOrder sortOrder) { Column = column; SortOrder = sortOrder; }
