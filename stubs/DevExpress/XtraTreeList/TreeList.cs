@@ -55,7 +55,7 @@ namespace DevExpress.XtraTreeList
         public TreeListOptionsCustomization OptionsCustomization { get; } = new TreeListOptionsCustomization();
         public TreeListOptionsLayout OptionsLayout { get; } = new TreeListOptionsLayout();
         public TreeListAppearanceCollection Appearance { get; } = new TreeListAppearanceCollection();
-        public TreeListAppearanceCollection AppearancePrint { get; } = new TreeListAppearanceCollection();
+        public TreeListPrintAppearanceCollection AppearancePrint { get; } = new TreeListPrintAppearanceCollection();
         public string KeyFieldName { get; set; } = "ID";
         public string ParentFieldName { get; set; } = "ParentID";
         public string DataMember { get; set; } = "";

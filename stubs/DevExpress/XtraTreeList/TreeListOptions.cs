@@ -132,6 +132,8 @@ namespace DevExpress.XtraTreeList
         public AppearanceObject VertLine { get; } = new AppearanceObject();
     }
 
+    public class TreeListPrintAppearanceCollection : TreeListAppearanceCollection { }
+
     public class TreeListHitInfo
     {
         internal TreeListHitInfo(TreeListNode node, TreeListColumn column, HitInfoType type, Rectangle bounds) { Node = node; Column = column; HitInfoType = type; Bounds = bounds; }
