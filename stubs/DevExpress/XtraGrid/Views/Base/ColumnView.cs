@@ -716,6 +716,11 @@ namespace DevExpress.XtraGrid.Views.Base
         public DevExpress.XtraGrid.Views.Grid.GridEditingMode EditingMode { get; set; }
     }
 
+    public class ColumnViewOptionsView
+    {
+        public bool ShowViewCaption { get; set; }
+    }
+
     public class ColumnViewOptionsSelection
     {
         public bool MultiSelect { get; set; }

@@ -267,7 +267,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         public enum GridState { Normal, Editing, Selection, Sizing, Scrolling }
     public enum GridEditingMode { Default, Inplace, EditForm, EditFormInplace, EditFormInplaceHideCurrentRow }
 
-    public class GridOptionsView
+    public class GridOptionsView : ColumnViewOptionsView
     {
         public bool ShowGroupPanel { get; set; } = true;
         public bool ColumnAutoWidth { get; set; } = true;
@@ -279,7 +279,6 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool EnableAppearanceOddRow { get; set; }
         public bool ColumnHeaderAutoHeight { get; set; }
         public bool ShowColumnHeaders { get; set; } = true;
-        public bool ShowViewCaption { get; set; }
         public bool ShowVerticalLines { get; set; } = true;
         public bool ShowHorizontalLines { get; set; } = true;
         public bool ShowDetailButtons { get; set; } = true;

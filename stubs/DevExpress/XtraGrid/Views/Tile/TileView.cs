@@ -101,7 +101,7 @@ namespace DevExpress.XtraGrid.Views.Tile
         public DevExpress.XtraEditors.TileControlScrollMode ScrollMode { get; set; }
     }
 
-    public class TileViewOptionsView { public bool ShowViewCaption { get; set; } }
+    public class TileViewOptionsView : ColumnViewOptionsView { }
     public class TileViewOptionsHtmlTemplate { public bool ItemAutoHeight { get; set; } }
 
     public class TileViewAppearances

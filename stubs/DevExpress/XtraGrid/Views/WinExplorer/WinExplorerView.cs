@@ -54,11 +54,10 @@ namespace DevExpress.XtraGrid.Views.WinExplorer
         public GridColumn CheckBoxColumn { get; set; }
     }
 
-    public class WinExplorerViewOptionsView
+    public class WinExplorerViewOptionsView : ColumnViewOptionsView
     {
         public WinExplorerViewStyle Style { get; set; }
         public bool ShowCheckBoxes { get; set; }
-        public bool ShowViewCaption { get; set; }
     }
 
     public class WinExplorerViewOptionsViewStyles
