@@ -16,7 +16,6 @@ namespace DevExpress.Utils.Html
         public DxHtmlElement ParentElement { get; private set; }
         public IList<DxHtmlElement> Children { get; } = new List<DxHtmlElement>();
         public DxHtmlStyle Style { get; } = new DxHtmlStyle();
-        public bool Hidden { get; set; }
 
         public void AppendChild(DxHtmlElement child) { child.ParentElement = this; Children.Add(child); }
 
@@ -26,9 +25,6 @@ namespace DevExpress.Utils.Html
         }
         public DxHtmlElement[] FindElementsByClass(string className) =>
             new[] { this }.Concat(Descendants()).Where(e => e.ClassName.Split(' ').Contains(className)).ToArray();
-        public DxHtmlElement FindElementById(string id) => new[] { this }.Concat(Descendants()).FirstOrDefault(e => e.Id == id);
-        public DxHtmlElement[] FindElementsByTag(string tag) =>
-            new[] { this }.Concat(Descendants()).Where(e => string.Equals(e.TagName, tag, StringComparison.OrdinalIgnoreCase)).ToArray();
 
         private static readonly Regex Tag = new Regex(@"<(/?)([A-Za-z][\w-]*)([^>]*?)(/?)>|([^<]+)", RegexOptions.Compiled);
         private static readonly Regex Attr = new Regex(@"([\w-]+)\s*=\s*(?:""([^""]*)""|'([^']*)')", RegexOptions.Compiled);
@@ -62,10 +58,6 @@ namespace DevExpress.Utils.Html
         public void SetProperty(string name, string value) => properties[name] = value;
         public string GetProperty(string name) => properties.TryGetValue(name, out var v) ? v : null;
         public void SetBackgroundColor(string color) => SetProperty("background-color", color);
-        public void SetBackgroundColor(System.Drawing.Color color) => SetProperty("background-color", System.Drawing.ColorTranslator.ToHtml(color));
         public void SetForeColor(string color) => SetProperty("color", color);
-        public void SetForeColor(System.Drawing.Color color) => SetProperty("color", System.Drawing.ColorTranslator.ToHtml(color));
-        public void SetBorderColor(string color) => SetProperty("border-color", color);
-        public void SetVisibility(string value) => SetProperty("visibility", value);
     }
 }
