@@ -267,7 +267,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         public enum GridState { Normal, Editing, Selection, Sizing, Scrolling }
     public enum GridEditingMode { Default, Inplace, EditForm, EditFormInplace, EditFormInplaceHideCurrentRow }
 
-    public class GridOptionsView
+    public class GridOptionsView : ColumnViewOptionsView
     {
         public bool ShowGroupPanel { get; set; } = true;
         public bool ColumnAutoWidth { get; set; } = true;
@@ -279,7 +279,6 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool EnableAppearanceOddRow { get; set; }
         public bool ColumnHeaderAutoHeight { get; set; }
         public bool ShowColumnHeaders { get; set; } = true;
-        public bool ShowViewCaption { get; set; }
         public bool ShowVerticalLines { get; set; } = true;
         public bool ShowHorizontalLines { get; set; } = true;
         public bool ShowDetailButtons { get; set; } = true;
@@ -426,6 +425,10 @@ namespace DevExpress.XtraGrid.Views.Grid
         public IEnumerator GetEnumerator() => Sorted.Select(c => new GridColumnSortInfo(c, c.SortOrder)).GetEnumerator();
     }
 
+}
+
+namespace DevExpress.XtraGrid.Columns
+{
     public class GridColumnSortInfo
     {
         public GridColumnSortInfo(GridColumn column, ColumnSortOrder sortOrder) { Column = column; SortOrder = sortOrder; }
