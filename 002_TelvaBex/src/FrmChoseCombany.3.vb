@@ -317,16 +317,16 @@ Partial Public Class FrmChoseCombany
                 Return
             End If
 
-            connectionState.Defaults = VelratoStartupConnectionDefaults.Resolve(My.Settings.server_name, My.Settings.name_sa, My.Settings.pas_sa, My.Settings.Company_db, Environment.MachineName)
+            connectionState.Defaults = SilaStartupConnectionDefaults.Resolve(My.Settings.server_name, My.Settings.name_sa, My.Settings.pas_sa, My.Settings.Company_db, Environment.MachineName)
             VelratoCloudRuntime.ValidateServerAccess(connectionState.Defaults.ServerName, connectionState.Defaults.CompanyDatabase)
 
             ' Settings are written back only when defaults had to be filled in.
             If connectionState.Defaults.UsesDefaultValues Then
                 Dim settingsUpdate As New StartupSettingsUpdate
                 settingsUpdate.State = connectionState
-                settingsUpdate.ConnectionString = VelratoStartupConnectionDefaults.BuildServerConnectionString(settingsUpdate.State.Defaults)
+                settingsUpdate.ConnectionString = SilaStartupConnectionDefaults.BuildServerConnectionString(settingsUpdate.State.Defaults)
 
-                VelratoSettingsStore.UpdateSettings(AddressOf settingsUpdate.Apply)
+                SilaSettingsStore.UpdateSettings(AddressOf settingsUpdate.Apply)
             End If
 
             ServerName = connectionState.Defaults.ServerName
@@ -487,9 +487,9 @@ Partial Public Class FrmChoseCombany
         Else
             ' A denial never falls back to the profiles provisioned on this machine. Other
             ' failures use them when they exist.
-            If loadResult.Failure Is Nothing OrElse Not VelratoBranchFallback.IsDenial(loadResult.Failure) Then
-                If VelratoBranchFallback.CompanyTableFromProfiles(CreateEmptyCompanyTable()) IsNot Nothing Then
-                    GridControl1.DataSource = VelratoBranchFallback.CompanyTableFromProfiles(CreateEmptyCompanyTable())
+            If loadResult.Failure Is Nothing OrElse Not SilaBranchFallback.IsDenial(loadResult.Failure) Then
+                If SilaBranchFallback.CompanyTableFromProfiles(CreateEmptyCompanyTable()) IsNot Nothing Then
+                    GridControl1.DataSource = SilaBranchFallback.CompanyTableFromProfiles(CreateEmptyCompanyTable())
                     GridControl1.Select()
                     ResidentStartupStatus.Text = "تعذر تحميل قائمة الشركات؛ تظهر الشركات المجهزة على هذا الجهاز."
                     SetSystemInfo()

@@ -61,8 +61,8 @@ Public Class FrmCrmAssign
         ConfigureLookup(RepEdit)
         ConfigureLookup(TypeEdit)
         ConfigureLookup(PriorityEdit)
-        RepEdit.Properties.DataSource = VelratoCrmDesktop.ReferenceData(service, "OwnerUser", 0)
-        TypeEdit.Properties.DataSource = VelratoCrmDesktop.ReferenceData(service, "ActivityTypeId", 0)
+        RepEdit.Properties.DataSource = SilaCrmDesktop.ReferenceData(service, "OwnerUser", 0)
+        TypeEdit.Properties.DataSource = SilaCrmDesktop.ReferenceData(service, "ActivityTypeId", 0)
         PriorityEdit.Properties.DataSource = FrmCrmEditor.OptionsFor("Priority", "Activity")
         PriorityEdit.EditValue = "Normal"
 

@@ -89,7 +89,7 @@ Public Class FrmCrmCompose
             Dim contactId = Convert.ToInt64(ContactsEdit.EditValue)
             Dim contact = service.Read("Contact", contactId)
             If VelratoCrmRules.HasUnresolvedTokens(MessageEdit.Text) Then Throw New ArgumentException("أكمل الخانات بين الأقواس قبل الإرسال")
-            Dim att = If(selectedPath = "", Nothing, VelratoCrmDesktop.MakeAttachment(selectedPath))
+            Dim att = If(selectedPath = "", Nothing, SilaCrmDesktop.MakeAttachment(selectedPath))
 
             Dim review = ContactsEdit.Text & Environment.NewLine & Convert.ToString(contact("WhatsApp")) & Environment.NewLine & Environment.NewLine & MessageEdit.Text & Environment.NewLine & "المرفق: " & AttachmentValue.Text
             ' Declining the review returns with nothing locked or queued.

@@ -96,8 +96,8 @@ Partial Public Class FrmCrmCustomerFile
 
     Public Shared Sub OpenForParty(owner As Form, partyId As Long)
         ' Returns without any message when the CRM desktop is not available.
-        If Not VelratoCrmDesktop.Available() Then Exit Sub
-        Dim s = VelratoCrmDesktop.CreateService()
+        If Not SilaCrmDesktop.Available() Then Exit Sub
+        Dim s = SilaCrmDesktop.CreateService()
         s.EnsureReadyForUse()
         ' The CRM party is ensured before the window is built. The form therefore always opens
         ' with a linked id, even for a card that had none.

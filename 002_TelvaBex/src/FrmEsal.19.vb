@@ -98,7 +98,7 @@ Partial Public Class FrmEsal
             Function() DonDocumentLable.Visible,
             Function() SaveForApproval())
 
-        SilaDocumentHistory.Attach(
+        VelratoDocumentHistory.Attach(
             Me, PanelControl1,
             Function() CLng(DocumentType_Sheet),
             Function() CLng(OBJ.ToDec(EsalID.Text)),
@@ -111,7 +111,7 @@ Partial Public Class FrmEsal
         ' When the print is deferred, nothing else runs now; this method passes itself so it can
         ' be called again later.
         If DeferWhileFastSaving(AddressOf PrintAfterShortcut) Then Exit Sub
-        If SilaDocumentKeys.InterceptPrint(Me) Then Exit Sub
+        If VelratoDocumentKeys.InterceptPrint(Me) Then Exit Sub
         BtnPrint_MouseDown(Nothing, Nothing)
     End Sub
 
@@ -124,7 +124,7 @@ Partial Public Class FrmEsal
     End Function
 
     Private Sub AttachDocumentEditingState(sender As Object, e As EventArgs) Handles MyBase.Load
-        SilaDocumentClassificationBinding.Attach(Me, ClassificationEditor,
+        VelratoDocumentClassificationBinding.Attach(Me, ClassificationEditor,
             Function() New VelratoDocumentClassificationIdentity("receipt", CLng(OBJ.ToDec(EsalID.Text)), CLng(OBJ.ToDec(DocumentType_Sheet))),
             Function() "",
             Sub(stored As SilaDocumentClassificationLevel)
@@ -133,7 +133,7 @@ Partial Public Class FrmEsal
 
         ' Editing state applies only to a saved receipt that is either not waiting (DocumentWait
         ' other than 1) or has DonDocumentLable visible.
-        SilaDocumentEditState.Attach(Me,
+        VelratoDocumentEditState.Attach(Me,
             Function() OBJ.ToDec(EsalID.Text) > 0 AndAlso (OBJ.ToDec(DocumentWait.Text) <> 1 OrElse DonDocumentLable.Visible),
             EsalID, DocumentWait, DonDocumentLable)
     End Sub
@@ -224,7 +224,7 @@ Partial Public Class FrmEsal
             .DefaultCostCenterID = costCenterID,
             .DefaultCurrencyID = If(Sheet_EsalCurrID <> Nothing, Sheet_EsalCurrID, OBJ.ToDec(SysCurrID)),
             .RequireCostCenter = (OBJ.ToDec(ProgDr("EnterTreeCost")) = 1),
-            .ProjectRequired = SilaProjectSettings.IsRequired(),
+            .ProjectRequired = VelratoProjectSettings.IsRequired(),
             .ShiftID = OBJ.ToDec(ShiftID.Text),
             .BranchID = OBJ.ToDec(BranchID.Text),
             .CanCreateAccounts = True,

@@ -7,7 +7,7 @@ Partial Public Class FrmFatora
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private Async Function LoadInvoiceInitialStateAsync(ByVal sender As Object, ByVal e As EventArgs) As Task(Of Boolean)
-        VelratoPendingDocumentWatermark.Attach(GridControl1, AddressOf HasPendingDocumentWatermark, BtnWaithigFatoraMesg)
+        SilaPendingDocumentWatermark.Attach(GridControl1, AddressOf HasPendingDocumentWatermark, BtnWaithigFatoraMesg)
         VelratoDocumentStateMark.Attach(Me, GridControl1, LblTitel, DeletedDocumentLable, DonDocumentLable, BtnWaithigFatoraMesg)
 
         EnsureItemPickerEditors()
@@ -16,8 +16,8 @@ Partial Public Class FrmFatora
             InitializeManufacturingBatchUi()
         End If
 
-        VelratoAccountQuickActions.Attach(TreeName, TreeID, AddressOf GetTreeQuickActionContext, Nothing)
-        VelratoAccountQuickActions.Attach(TreeName_2, TreeID_2, AddressOf GetTree2QuickActionContext, Nothing)
+        SilaAccountQuickActions.Attach(TreeName, TreeID, AddressOf GetTreeQuickActionContext, Nothing)
+        SilaAccountQuickActions.Attach(TreeName_2, TreeID_2, AddressOf GetTree2QuickActionContext, Nothing)
 
         colMaxUnitKmia.FieldName = "DisplayMaxUnitKmia"
         colItemCost.DisplayFormat.FormatString = "n6"

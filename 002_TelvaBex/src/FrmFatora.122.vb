@@ -1047,7 +1047,7 @@ Partial Public Class FrmFatora
 
             ' Any queued cashier command is rejected before the failure is recorded and shown.
             RejectDeferredCashierCommand()
-            SilaFailureDiagnostics.Capture(ex, "Invoice.Import", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "Invoice.Import", "", Nothing)
             If SmartImportRejectLine("تعذر إكمال تحديث بيانات الصنف. راجع البيانات ثم أعد المحاولة.") Then
                 ClearItemDetails(False)
                 Exit Function

@@ -14,7 +14,7 @@ Partial Public Class FrmFatora
         Dim printBatch As CashierPrintBatch = Nothing
         Try
             ' BR-INV-06/07: Refuse while a seeded suspend row locks this invoice.
-            If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseSeededSuspend(Me, VelratoBranchHeader.Invoice,
+            If VelratoBranchMode.IsBranchDatabase AndAlso VelratoBranchMode.RefuseSeededSuspend(Me, SilaBranchHeader.Invoice,
                 OBJ.ToDec(FatoraID.Text), DocumentType_Sheet) Then Exit Sub
             ' The batch exists only when print recovery is on and the sheet is a restaurant one.
             ' Every use below checks it for Nothing.

@@ -213,8 +213,8 @@ Partial Public Class FrmFatora
             Return
         End If
         _entryPlacementActive = True
-        SilaWorkspaceThemeHelper.ApplySemanticBackground(ItemBarcode,
-            SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor, SilaWorkspaceThemeHelper.SuccessColor, 0.06F))
+        VelratoWorkspaceThemeHelper.ApplySemanticBackground(ItemBarcode,
+            VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor, VelratoWorkspaceThemeHelper.SuccessColor, 0.06F))
         AddHandler ItemBarcode.Properties.CustomDisplayText, AddressOf ItemBarcode_CustomDisplayTextForBar
         ' Syncing before the handlers are added keeps this first assignment from echoing back.
         BarEntryRepeatItem.Checked = ChSkipAddKmia.Checked
@@ -472,11 +472,11 @@ Partial Public Class FrmFatora
                 Return
             End If
             EntryTipPanel.Visible = True
-            Dim tipColor = SilaWorkspaceThemeHelper.Blend(SilaWorkspaceThemeHelper.WindowColor,
+            Dim tipColor = VelratoWorkspaceThemeHelper.Blend(VelratoWorkspaceThemeHelper.WindowColor,
                 DevExpress.LookAndFeel.DXSkinColors.FillColors.Primary, 0.14F)
             EntryTipPanel.Appearance.BackColor = tipColor
             EntryTipPanel.Appearance.Options.UseBackColor = True
-            EntryTipLabel.Appearance.ForeColor = SilaWorkspaceThemeHelper.GetTextColor(tipColor)
+            EntryTipLabel.Appearance.ForeColor = VelratoWorkspaceThemeHelper.GetTextColor(tipColor)
             EntryTipLabel.Appearance.Options.UseForeColor = True
             ' The hint is marked seen as soon as it is shown, so it appears only once even if the
             ' form closes early.

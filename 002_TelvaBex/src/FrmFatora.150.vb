@@ -80,7 +80,7 @@ Partial Public Class FrmFatora
                 .UserName = userCaption
             }
             If Not companyTable Is Nothing AndAlso companyTable.Rows.Count > 0 Then
-                SilaMarbleReportBrand.ApplyCompanyInfo(reportHeader, companyTable.Rows(0))
+                VelratoMarbleReportBrand.ApplyCompanyInfo(reportHeader, companyTable.Rows(0))
             End If
             Dim numberSnapshot As VelratoNumberFormat.Snapshot = VelratoNumberFormat.Capture(connectionString)
             Using report As New RptMarbleWorkOrderSketch()

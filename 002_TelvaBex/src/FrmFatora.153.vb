@@ -210,7 +210,7 @@ Partial Public Class FrmFatora
         ''' 0 and 0.
         ''' </summary>
         Friend Sub LoadExpenseSources()
-            Dim sourcesTable = SilaInvoiceExpenseService.LoadLegacySources(Sources.ConnectionString, Sources.FatoraId, Sources.DocumentType)
+            Dim sourcesTable = VelratoInvoiceExpenseService.LoadLegacySources(Sources.ConnectionString, Sources.FatoraId, Sources.DocumentType)
             SourceCount = sourcesTable.Rows.Count
             ' CBool and Convert.ToDecimal throw InvalidCastException on a DBNull IsPosted or
             ' BaseAmount.

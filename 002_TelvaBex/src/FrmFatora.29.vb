@@ -243,9 +243,9 @@ Partial Public Class FrmFatora
 
                 ' The project and branch tags are written before the lines. Any tag error stops
                 ' the save before lines are posted.
-                ERR = VelratoDimensionTags.SyncQaidNoProject(QaidID.Text, ProjectID.Text, ProjectItemID.Text)
+                ERR = SilaDimensionTags.SyncQaidNoProject(QaidID.Text, ProjectID.Text, ProjectItemID.Text)
                 If ERR <> "" Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.SaveTblQaid", Me, ERR, "") : Exit Sub
-                ERR = VelratoDimensionTags.SyncQaidBranch(QaidID.Text, 0, 0, BranchID.Text)
+                ERR = SilaDimensionTags.SyncQaidBranch(QaidID.Text, 0, 0, BranchID.Text)
                 If ERR <> "" Then FrmVelratoErrorDetails.ShowFailure("تعذر إكمال تحديث البيانات. أعد فتح المستند للتحقق من النتيجة قبل تكرار العملية.", New InvalidOperationException(ERR), "FrmFatora.SaveTblQaid", Me, ERR, "") : Exit Sub
 
                 ' TreeIDs is handed over here and is not used again in this method.

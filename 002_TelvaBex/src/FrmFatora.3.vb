@@ -343,8 +343,8 @@ Partial Public Class FrmFatora
         End If
         Dim connectionString As String = OBJ.SQLconn.ConnectionString
         Try
-            Dim userNumber As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
-            Dim scopeIdentity As String = SilaWorkspaceAuthorizationService.CurrentScopeIdentity()
+            Dim userNumber As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
+            Dim scopeIdentity As String = VelratoWorkspaceAuthorizationService.CurrentScopeIdentity()
             Dim marbleService As New SilaMarbleFactoryService(connectionString, userNumber, MarbleCompanyGuard(connectionString, userNumber, scopeIdentity))
             Dim result As SilaMarbleCloneResult = marbleService.CloneInvoiceDetails(sourceInvoice, sourceSheet, newInvoice, newSheet, map, Nothing)
             If Not result.TargetSupportsMarble Then
@@ -442,7 +442,7 @@ Partial Public Class FrmFatora
         Try
             Dim connectionString As String = OBJ.SQLconn.ConnectionString
             Dim sourceExpenseLines As List(Of VelratoInvoiceExpenseLine) =
-                SilaInvoiceExpenseService.LoadLines(connectionString, srcInvoice, srcSheet)
+                VelratoInvoiceExpenseService.LoadLines(connectionString, srcInvoice, srcSheet)
             If sourceExpenseLines.Count > 0 Then
                 ' Only tree, notes and value are carried over, so the target's lines are saved as
                 ' new lines of their own.
@@ -450,9 +450,9 @@ Partial Public Class FrmFatora
                     sourceExpenseLines.Select(
                         Function(line) New VelratoInvoiceExpenseLine() With {.ExpenseTreeId = line.ExpenseTreeId, .Notes = line.Notes, .Value = line.Value}).
                     ToList()
-                SilaInvoiceExpenseService.SaveLines(
+                VelratoInvoiceExpenseService.SaveLines(
                     connectionString, newInvoice, newSheet, targetExpenseLines,
-                    SilaInvoiceExpenseService.LoadAllocationMode(connectionString, srcInvoice, srcSheet), Nothing)
+                    VelratoInvoiceExpenseService.LoadAllocationMode(connectionString, srcInvoice, srcSheet), Nothing)
             End If
 
             '--- Manual allocation plus the root percentage reproduces the source
@@ -476,7 +476,7 @@ Partial Public Class FrmFatora
                     End If
                 Next
                 If inputs.Count > 0 Then
-                    SilaInvoiceExpenseService.SaveAllocationInputs(connectionString, newInvoice, newSheet, inputs)
+                    VelratoInvoiceExpenseService.SaveAllocationInputs(connectionString, newInvoice, newSheet, inputs)
                 End If
             End If
             Return True

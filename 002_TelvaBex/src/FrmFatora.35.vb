@@ -22,7 +22,7 @@ Partial Public Class FrmFatora
         Dim TempTblNoName As String
 
         If FormType_Number <> 0 Then
-            Dim SheetCondition As String = SilaBranchScope.BookCondition("BranchID")
+            Dim SheetCondition As String = VelratoBranchScope.BookCondition("BranchID")
             If OBJ.ToDec(User) <> 0 Then
                 SheetCondition = SheetCondition & " AND SheetID IN (SELECT SheetID FROM TblGroupAndSheet WHERE GroupNo=(SELECT GroupNo FROM TblUser WHERE UserNo=" & User & "))"
             End If
@@ -34,7 +34,7 @@ Partial Public Class FrmFatora
             Dim SheetsCount As Integer = SheetDt.Rows.Count
             If SheetsCount > 1 Then
                 Using frm As New FrmSearch
-                    frm.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=" & MainFormType & SheetCondition & SilaInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
+                    frm.Query = "SELECT SheetID AS i, SheetID AS no, SheetName AS name, TblNoName AS Col5 FROM TblSheet WHERE Del<>1 AND DocumentType=" & MainFormType & SheetCondition & VelratoInvoiceStartupCache.BookOrderBy("BranchID", "SheetID")
                     frm.GridView1.Columns.ColumnByName("colName").Caption = "اسـم الدفتر"
                     frm.Height = 400
                     frm.Text = "الـرجـاء إخـتـيـار دفـتـر"

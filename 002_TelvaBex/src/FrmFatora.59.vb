@@ -213,7 +213,7 @@ Partial Public Class FrmFatora
         End If
         If Not IsNothing(UserDr) Then
             ' LockActionFor receives 1 for unlock and 0 for lock, matching the two message texts.
-            If Not DocumentLockAllowed(SilaDocumentStateAction.LockActionFor(If(Not IsNothing(e), 1, 0))) Then
+            If Not DocumentLockAllowed(VelratoDocumentStateAction.LockActionFor(If(Not IsNothing(e), 1, 0))) Then
                 XtraMessageBox.Show("عذرًا... لا تملك صلاحية «" & If(IsNothing(e), "قفل وفتح", "فتح القفل") & "» هذا النوع من المستندات.", "رسـالة", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Exit Sub
             End If

@@ -215,8 +215,8 @@ Partial Public Class FrmFatora
                 .RightToLeft = Windows.Forms.RightToLeft.Yes,
                 .FlowDirection = FlowDirection.LeftToRight
             }
-            Dim confirmButton As New SilaManufacturingDialogCommand("Confirm") With {.Name = "ConfirmManufacturingValuation"}
-            Dim cancelButton As New SilaManufacturingDialogCommand("Cancel") With {.Name = "CancelManufacturingValuation"}
+            Dim confirmButton As New VelratoManufacturingDialogCommand("Confirm") With {.Name = "ConfirmManufacturingValuation"}
+            Dim cancelButton As New VelratoManufacturingDialogCommand("Cancel") With {.Name = "CancelManufacturingValuation"}
             If readOnlyView Then
                 confirmButton.Text = "إغلاق"
                 confirmButton.AccessibleName = confirmButton.Text

@@ -276,7 +276,7 @@ Partial Public Class FrmFatora
         If documentID <= 0 Then Exit Sub
         ' Pending edits are flushed before the stored level overwrites the editor.
         ClassificationEditor.FlushPending()
-        ClassificationEditor.Level = VelratoDocumentClassificationChange.ReadStoredLevel(New VelratoDocumentClassificationIdentity("invoice", documentID, OBJ.ToDec(DocumentType_Sheet)))
+        ClassificationEditor.Level = SilaDocumentClassificationChange.ReadStoredLevel(New VelratoDocumentClassificationIdentity("invoice", documentID, OBJ.ToDec(DocumentType_Sheet)))
     End Sub
 
     Private Sub AttachDocumentEditingState(sender As Object, e As EventArgs) Handles MyBase.Load

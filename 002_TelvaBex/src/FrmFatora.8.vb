@@ -51,7 +51,7 @@ Partial Public Class FrmFatora
         AddHandler GridView1.DoubleClick, AddressOf InvoiceAllocationPercentDoubleClick
         InitializeInvoiceExpensePresentation()
         ApplyInvoiceExpenseUiState()
-        VelratoScreenLayoutMenuHelper.AttachLateInvoiceLayoutPage(Me, _expensePage)
+        SilaScreenLayoutMenuHelper.AttachLateInvoiceLayoutPage(Me, _expensePage)
     End Sub
 
     Private Function AddInvoiceExpenseColumn(ByVal field As String, ByVal caption As String, ByVal format As String) As DevExpress.XtraGrid.Columns.GridColumn

@@ -120,28 +120,28 @@ Partial Public Class FrmFatora
         ' Receipt notes always hide prices, whatever the user's cost rights.
         If receiptNote OrElse Not ManufacturingBatchCanSeeCosts() Then
             Report.HidePrices()
-            SilaNumberOutputOnly.SuppressAliases(printData.Products, {"__Number_UnitCost"})
+            VelratoNumberOutputOnly.SuppressAliases(printData.Products, {"__Number_UnitCost"})
         End If
         If a5 Then Report.PaperKind = DevExpress.Drawing.Printing.DXPaperKind.A5
 
         Dim printNumberFormat = VelratoNumberFormat.Capture(readContext.Journal.ConnectionString)
         ' Each call receives the "n3" text set earlier as its last argument, so those earlier
         ' assignments must run first.
-        Report.Parameters.Item("ProductsMaterialsTotal").Value = SilaNumberOutputOnly.Text(
+        Report.Parameters.Item("ProductsMaterialsTotal").Value = VelratoNumberOutputOnly.Text(
             printNumberFormat, VelratoNumberKind.Amount, productsMaterialsTotal, Report.Parameters.Item("ProductsMaterialsTotal").Value)
-        Report.Parameters.Item("ProductsExpensesTotal").Value = SilaNumberOutputOnly.Text(
+        Report.Parameters.Item("ProductsExpensesTotal").Value = VelratoNumberOutputOnly.Text(
             printNumberFormat, VelratoNumberKind.Amount, productsExpensesTotal, Report.Parameters.Item("ProductsExpensesTotal").Value)
-        Report.Parameters.Item("ProductsGrandTotal").Value = SilaNumberOutputOnly.Text(
+        Report.Parameters.Item("ProductsGrandTotal").Value = VelratoNumberOutputOnly.Text(
             printNumberFormat, VelratoNumberKind.Amount, productsGrandTotal, Report.Parameters.Item("ProductsGrandTotal").Value)
         Dim expensesTotal = SilaManufacturingPrintData.SumColumn(printData.Expenses, "Amount")
-        Report.Parameters.Item("ExpensesTotal").Value = SilaNumberOutputOnly.Text(
+        Report.Parameters.Item("ExpensesTotal").Value = VelratoNumberOutputOnly.Text(
             printNumberFormat, VelratoNumberKind.Amount, expensesTotal, Report.Parameters.Item("ExpensesTotal").Value)
         ' Net, discount note and amount in words are rebuilt only when an amount format override
         ' exists. Otherwise the "n3" text set above stays.
         If printNumberFormat.GetOverride(VelratoNumberKind.Amount).HasValue Then
-            Report.Parameters.Item("RawNet").Value = SilaNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, netPayable, "") & " " & currencyLabel
+            Report.Parameters.Item("RawNet").Value = VelratoNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, netPayable, "") & " " & currencyLabel
             If discountTotal <> 0 Then
-                Report.Parameters.Item("RawDiscountNote").Value = " (الإجمالي " & SilaNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, grossTotal, "") & " - الخصم " & SilaNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, discountTotal, "") & ")"
+                Report.Parameters.Item("RawDiscountNote").Value = " (الإجمالي " & VelratoNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, grossTotal, "") & " - الخصم " & VelratoNumberOutputOnly.Text(printNumberFormat, VelratoNumberKind.Amount, discountTotal, "") & ")"
             End If
             Report.Parameters.Item("CharTotal").Value =
                 SilaNumberDisplayHooks.AmountWords(printNumberFormat, productsGrandTotal,
@@ -243,7 +243,7 @@ Partial Public Class FrmFatora
                             form.TempBarcode = Convert.ToString(OBJ.GetValue("SELECT ItemBarcode FROM dbo.TblItem WHERE ItemID=" & itemId.ToString(System.Globalization.CultureInfo.InvariantCulture), "ItemBarcode"))
                             form.TempText1 = itemName
 
-                            Dim BranchInfo As DataTable = SilaBranchInfoProvider.ReadInfo(BranchID.Text)
+                            Dim BranchInfo As DataTable = VelratoBranchInfoProvider.ReadInfo(BranchID.Text)
 
                             If BranchInfo IsNot Nothing AndAlso BranchInfo.Rows.Count > 0 Then
                                 form.TempTitel = Convert.ToString(BranchInfo.Rows(0)("Titel"))

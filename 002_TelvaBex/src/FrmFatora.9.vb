@@ -121,9 +121,9 @@ Partial Public Class FrmFatora
         Try
             ' If the current lines cannot be committed, the error is shown and the refresh stops,
             ' leaving the displayed total unchanged.
-            currentLineExpenses = SilaInvoiceExpenseService.SumExpenseLines(_expenseEntry.CommitLines())
+            currentLineExpenses = VelratoInvoiceExpenseService.SumExpenseLines(_expenseEntry.CommitLines())
         Catch ex As Exception
-            _expenseStatus.Text = SilaFailureDiagnostics.CustomerFailureMessage(
+            _expenseStatus.Text = VelratoFailureDiagnostics.CustomerFailureMessage(
                 ex, "FrmFatora.RefreshExpenseTotalsAndAllocation", ex.Message)
             SetInvoiceExpensePreviewError(ex.Message)
             Exit Sub
@@ -185,7 +185,7 @@ Partial Public Class FrmFatora
             Next
             ' requireComplete is False, so incomplete inputs still produce a preview instead of an
             ' error.
-            Dim previewTable = SilaInvoiceExpenseService.PreviewPurchaseAllocation(
+            Dim previewTable = VelratoInvoiceExpenseService.PreviewPurchaseAllocation(
                 table,
                 OBJ.ToDec(FatoraTotal.Text),
                 OBJ.ToDec(CurrSarf.Text),
@@ -226,7 +226,7 @@ Partial Public Class FrmFatora
             End If
         Catch ex As Exception
             _expenseStatus.Text =
-                SilaFailureDiagnostics.CustomerFailureMessage(ex, "FrmFatora.RefreshExpenseTotalsAndAllocation", "معاينة التوزيع: " & ex.Message)
+                VelratoFailureDiagnostics.CustomerFailureMessage(ex, "FrmFatora.RefreshExpenseTotalsAndAllocation", "معاينة التوزيع: " & ex.Message)
             SetInvoiceExpensePreviewError(_expenseStatus.Text)
         End Try
     End Sub
@@ -268,11 +268,11 @@ Partial Public Class FrmFatora
             If (FormType_Number = 2 OrElse FormType_Number = 4) AndAlso table IsNot Nothing Then
                 ' The preview result is discarded. The call runs only so that its exceptions,
                 ' stricter when requireComplete is True, fail validation.
-                SilaInvoiceExpenseService.PreviewPurchaseAllocation(
+                VelratoInvoiceExpenseService.PreviewPurchaseAllocation(
                     table,
                     OBJ.ToDec(FatoraTotal.Text),
                     OBJ.ToDec(CurrSarf.Text),
-                    SilaInvoiceExpenseService.SumExpenseLines(draftLines) _
+                    VelratoInvoiceExpenseService.SumExpenseLines(draftLines) _
                     + _expenseLegacyTotal,
                     InvoiceExpenseDraftAllocationMode,
                     requireComplete)
@@ -425,14 +425,14 @@ Partial Public Class FrmFatora
                 ' Form type 14 writes inside the manufacturing batch writer scope. For other types
                 ' Using receives Nothing and nothing is disposed.
                 Using scope = If(formType = 14, SilaManufacturingBatchService.EnterBatchWriter(connectionHandle, tx), Nothing)
-                    SilaInvoiceExpenseService.SaveLines(
+                    VelratoInvoiceExpenseService.SaveLines(
                         connectionHandle, tx, invoice, sheet, lines, mode, expected)
                     ' Per-line allocation inputs are stored only for non-manufacturing documents.
                     If formType <> 14 Then
-                        SilaInvoiceExpenseService.SaveAllocationInputs(
+                        VelratoInvoiceExpenseService.SaveAllocationInputs(
                             connectionHandle, tx, invoice, sheet, inputs)
                     End If
-                    reloadedLines = SilaInvoiceExpenseService.LoadLines(
+                    reloadedLines = VelratoInvoiceExpenseService.LoadLines(
                         connectionHandle, tx, invoice, sheet)
                     ' The snapshot is captured after the writes and returned, so the next save on
                     ' this form expects exactly the state this transaction committed.
@@ -496,7 +496,7 @@ Partial Public Class FrmFatora
             OBJ.ToDec(FatoraID.Text) <= 0 OrElse OBJ.ToDec(DocumentWait.Text) <> 1 Then Exit Sub
 
         ' تنسخ مصاريف القالب الافتراضية فقط عند إضافة الصنف إلى مذكرة مسودة غير مصفوفة.
-        SilaInvoiceExpenseService.CopyTemplateDefaults(
+        VelratoInvoiceExpenseService.CopyTemplateDefaults(
             OBJ.SQLconn.ConnectionString, CLng(OBJ.ToDec(FatoraID.Text)),
             CLng(DocumentType_Sheet), productId)
         RefreshInvoiceExpenseUi()

@@ -119,7 +119,7 @@ Public Class FrmFatoraMasrof
         SilaGridPrint.PrepareRightToLeft(printableComponentLink1)
         printableComponentLink1.RightToLeftLayout = True
 
-        SilaReportFrame.Apply(printableComponentLink1, BuildPrintFrame())
+        VelratoReportFrame.Apply(printableComponentLink1, BuildPrintFrame())
 
         PrintingSystemX.ExportOptions.PrintPreview.DefaultFileName = "إجمالي مصاريف فاتورة"
         FrmReport.docViewer.DocumentSource = printableComponentLink1
@@ -209,17 +209,17 @@ Public Class FrmFatoraMasrof
                     Using SQLTrans = SQLConn.BeginTransaction(Data.IsolationLevel.Serializable)
                         ' A stored ByPercentage mode is always kept. Any other mode is replaced by
                         ' the toggle: on gives ByCurrentUnit, off gives ByValue.
-                        Dim allocationMode = SilaInvoiceExpenseService.LoadAllocationMode(connectionString, TempFatoraMasrofID, FatroaType_Sheet)
+                        Dim allocationMode = VelratoInvoiceExpenseService.LoadAllocationMode(connectionString, TempFatoraMasrofID, FatroaType_Sheet)
                         If allocationMode <> SilaInvoiceExpenseAllocationMode.ByPercentage Then
                             allocationMode = If(FatoraMasrofSetType.IsOn, SilaInvoiceExpenseAllocationMode.ByCurrentUnit, SilaInvoiceExpenseAllocationMode.ByValue)
                         End If
 
-                        SilaInvoiceExpenseService.SaveAllocationMode(SQLConn, SQLTrans, TempFatoraMasrofID, FatroaType_Sheet, allocationMode)
+                        VelratoInvoiceExpenseService.SaveAllocationMode(SQLConn, SQLTrans, TempFatoraMasrofID, FatroaType_Sheet, allocationMode)
 
                         ' In this branch the expense total is read again inside the serializable
                         ' transaction, so the on-screen total is not used.
-                        Dim expenseTotals = SilaInvoiceExpenseService.GetManufacturingExpenseTotals(SQLConn, SQLTrans, TempFatoraMasrofID, FatroaType_Sheet, 0D)
-                        SilaInvoiceExpenseService.ApplyInvoiceCosts(SQLConn, SQLTrans, TempFatoraMasrofID, FatroaType_Sheet, expenseTotals.Total,
+                        Dim expenseTotals = VelratoInvoiceExpenseService.GetManufacturingExpenseTotals(SQLConn, SQLTrans, TempFatoraMasrofID, FatroaType_Sheet, 0D)
+                        VelratoInvoiceExpenseService.ApplyInvoiceCosts(SQLConn, SQLTrans, TempFatoraMasrofID, FatroaType_Sheet, expenseTotals.Total,
                                                                     allocationMode, includeElectronicAsCash, False)
                         SQLTrans.Commit()
                     End Using

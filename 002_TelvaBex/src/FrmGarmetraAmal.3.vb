@@ -25,7 +25,7 @@ Partial Public Class FrmGarmetraAmal
     Private Sub AttachWorkOrderBalance(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The flag keeps a repeated Load from subscribing twice.
         If Not _workOrderBalanceAttached Then
-            AddHandler VelratoBranchSession.WorkBranchChanged, AddressOf WorkOrderBalanceBranchChanged
+            AddHandler SilaBranchSession.WorkBranchChanged, AddressOf WorkOrderBalanceBranchChanged
             _workOrderBalanceAttached = True
         End If
     End Sub
@@ -36,7 +36,7 @@ Partial Public Class FrmGarmetraAmal
     ''' </summary>
     Private Sub DetachWorkOrderBalance(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         If _workOrderBalanceAttached Then
-            RemoveHandler VelratoBranchSession.WorkBranchChanged, AddressOf WorkOrderBalanceBranchChanged
+            RemoveHandler SilaBranchSession.WorkBranchChanged, AddressOf WorkOrderBalanceBranchChanged
             _workOrderBalanceAttached = False
         End If
     End Sub
@@ -104,11 +104,11 @@ Partial Public Class FrmGarmetraAmal
     Private Sub ApplyWorkOrderBranchBalanceOutput(ByVal report As DevExpress.XtraReports.UI.XtraReport, ByVal balance As SilaScopedAccountBalanceResult, ByVal currencyName As String, ByVal mobileText As String)
         ' A missing, incomplete or no-longer-current balance hides the balance field instead of
         ' printing a figure.
-        If balance Is Nothing OrElse Not balance.IsComplete OrElse Not VelratoScopedAccountBalance.IsCurrent(balance) Then
+        If balance Is Nothing OrElse Not balance.IsComplete OrElse Not SilaScopedAccountBalance.IsCurrent(balance) Then
             VelratoCustomerPrintFields.HideUnavailableBalance(report)
             Return
         End If
-        Dim displayBranchName = VelratoScopedAccountBalance.PrintBranchName(balance)
+        Dim displayBranchName = SilaScopedAccountBalance.PrintBranchName(balance)
         ' The dash separator is added only when there is a branch name, so an empty name leaves no
         ' leading dash.
         If displayBranchName <> "" Then

@@ -68,7 +68,7 @@ Partial Public Class FrmHarakatKhedma
             sqlWhere &= " AND b.FatoraNote=N'" & FatoraNote.Text.Trim.Replace("'", "''") & "'"
         End If
         ' The alias "b" ties the shift condition to TblKhedma in the join below.
-        sqlWhere &= SilaHospitalShiftGuard.BuildShiftFilter(CmbShift, "b")
+        sqlWhere &= VelratoHospitalShiftGuard.BuildShiftFilter(CmbShift, "b")
 
         ' FORMAT returns text, so Kmia and Sum reach the report as strings. The totals below parse
         ' them back, so the format must stay parseable as a decimal.
@@ -93,7 +93,7 @@ Partial Public Class FrmHarakatKhedma
         'خاص بنتائج الاشعة بحيث يتم تغيير أسم الطبيب في حالة تحليل عينة اذ تكون قيمتة بدون وكذلك اسم الشركة في حالة كانت قيمتة null
 
         Dim rpt As New Rpt_harakat_khedma_group
-        SilaReportBranding.ApplyFooter(rpt)
+        VelratoReportBranding.ApplyFooter(rpt)
         rpt.DataSource = dt
         rpt.Parameters("SumTotal").Value = OBJ.ToDec(dt.AsEnumerable().Sum(Function(x) Convert.ToDecimal(x("Sum"))), "n3")
         rpt.Parameters("SumKmia").Value = OBJ.ToDec(dt.AsEnumerable().Sum(Function(x) Convert.ToDecimal(x("Kmia"))), "n3")

@@ -98,7 +98,7 @@ Partial Public Class FrmItemHaraka
 
         ' The chosen item must still fall inside the category, group and classification filters.
         ' Otherwise the selection is dropped and the check fails.
-        If VelratoItemMasterQueryHelper.MatchesItem(OBJ.SQLconn.ConnectionString, currentItemID, CurrentItemFilter()) Then
+        If SilaItemMasterQueryHelper.MatchesItem(OBJ.SQLconn.ConnectionString, currentItemID, CurrentItemFilter()) Then
             Return True
         End If
 
@@ -146,10 +146,10 @@ Partial Public Class FrmItemHaraka
         ' the table throws.
         GridView1.BeginDataUpdate()
         Try
-            VelratoInventoryReportQueryPolicy.ProtectReportData(table)
+            SilaInventoryReportQueryPolicy.ProtectReportData(table)
             GridControl1.DataSource = table
 
-            VelratoInventoryReportQueryPolicy.ProtectAmountColumns(GridView1)
+            SilaInventoryReportQueryPolicy.ProtectAmountColumns(GridView1)
             Dim RowCount As Integer = If(table Is Nothing, 0, table.Rows.Count)
             ' Auto row height is kept only for results within the limit. A Nothing table counts as
             ' zero rows and keeps auto height.
@@ -329,7 +329,7 @@ Partial Public Class FrmItemHaraka
 
         GridControl1.DataSource = Nothing
         ' The range defaults to the fiscal year start through today.
-        FromDate.EditValue = VelratoInventoryReportDateDefaults.FiscalYearStart(ProgDr, Today)
+        FromDate.EditValue = SilaInventoryReportDateDefaults.FiscalYearStart(ProgDr, Today)
         ToDate.EditValue = Today
         ' The footer presenter is created lazily, and Load calls this before Shown, so it must
         ' exist before Clear is called.
@@ -397,7 +397,7 @@ Partial Public Class FrmItemHaraka
         EnsureReportPresentation()
         If GridView1.DataRowCount > 0 Then
             _reportFooterPresenter.SetModel(VelratoInventoryReportFooterModel.FromItemMovementRows(
-                VelratoInventoryReportQueryPolicy.EnumerateFilteredRows(GridView1)))
+                SilaInventoryReportQueryPolicy.EnumerateFilteredRows(GridView1)))
         Else
             _reportFooterPresenter.Clear()
         End If

@@ -15,7 +15,7 @@ Partial Public Class FrmItemJard
         ' On a branch database, RefuseSeededDocument can block the save.
         If VelratoBranchMode.IsBranchDatabase AndAlso
             VelratoBranchMode.RefuseSeededDocument(Me,
-                VelratoBranchHeader.Invoice,
+                SilaBranchHeader.Invoice,
                 OBJ.ToDec(FatoraID.Text),
                 CLng(DocumentType_Sheet)) Then Exit Sub
 
@@ -88,7 +88,7 @@ Partial Public Class FrmItemJard
                 .GarmetraAmalID = OBJ.ToDec(GarmetraAmalID.Text),
                 .GarmetraAmalHarakaType = OBJ.ToDec(GarmetraAmalHarakaType.SelectedIndex),
                 .CountDate = countDate,
-                .DocumentClassification = If(VelratoDocumentClassification.LabelEnabled() AndAlso OBJ.ToDec(FatoraID.Text) = 0, CType(ClassificationEditor.Level, SilaDocumentClassificationLevel?), Nothing)
+                .DocumentClassification = If(SilaDocumentClassification.LabelEnabled() AndAlso OBJ.ToDec(FatoraID.Text) = 0, CType(ClassificationEditor.Level, SilaDocumentClassificationLevel?), Nothing)
             }
 
             Dim saveState As SilaSaveStatusOperation = SaveStatus.BeginOperation()

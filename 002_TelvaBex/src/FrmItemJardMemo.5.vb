@@ -475,7 +475,7 @@ Partial Public Class FrmItemJardMemo
         ' This runs first, while the current memo's fields are still set.
         ClassificationEditor.FlushPending()
         Using SaveStatus.BeginLoading()
-            VelratoDeletedDocumentUi.Apply(Me, False)
+            SilaDeletedDocumentUi.Apply(Me, False)
             CurrentSessionDeleted = False
             SavedClassification = SilaDocumentClassificationLevel.Normal
             ClassificationEditor.Level = SavedClassification

@@ -46,7 +46,7 @@ Partial Public Class FrmMain
     ''' round exits early or fails.
     ''' </summary>
     Private Async Sub LogoutTimer_Tick(sender As Object, e As EventArgs) Handles LogoutTimer.Tick
-        If LogoutCheckRunning OrElse VelratoCompanyLinkState.IsLost Then
+        If LogoutCheckRunning OrElse SilaCompanyLinkState.IsLost Then
             Exit Sub
         End If
 
@@ -226,7 +226,7 @@ Partial Public Class FrmMain
     '                 REMINDER TIMER - LOAD DUE ALERTS
     ' ===================================================================
     Private Async Sub ReminderTimerTick(sender As Object, e As EventArgs)
-        If _reminderRunning OrElse Me.IsDisposed OrElse VelratoCompanyLinkState.IsLost Then
+        If _reminderRunning OrElse Me.IsDisposed OrElse SilaCompanyLinkState.IsLost Then
             Exit Sub
         End If
 
@@ -251,7 +251,7 @@ Partial Public Class FrmMain
             ' The database work runs off the UI thread. The machine name is read before that.
             Dim roundResult As ReminderRoundResult = Await Task.Run(Function() LoadReminderRound(connectionString, userNo, machineName))
 
-            If Me.IsDisposed OrElse VelratoCompanyLinkState.IsLost OrElse sessionKey <> VelratoSessionContext.Current.CacheKey Then
+            If Me.IsDisposed OrElse SilaCompanyLinkState.IsLost OrElse sessionKey <> VelratoSessionContext.Current.CacheKey Then
                 Exit Sub
             End If
 
@@ -273,7 +273,7 @@ Partial Public Class FrmMain
             Trace.WriteLine("Reminder round failed: " & ex.GetType().Name & ": " & ex.Message)
         Finally
             _reminderRunning = False
-            If Not Me.IsDisposed AndAlso Not VelratoCompanyLinkState.IsLost AndAlso _reminderTimer IsNot Nothing AndAlso VelratoSessionContext.Current.CacheKey = _reminderSessionKey Then
+            If Not Me.IsDisposed AndAlso Not SilaCompanyLinkState.IsLost AndAlso _reminderTimer IsNot Nothing AndAlso VelratoSessionContext.Current.CacheKey = _reminderSessionKey Then
                 ' Interval is in milliseconds.
                 _reminderTimer.Interval = nextSeconds * 1000
                 _reminderTimer.Start()

@@ -28,7 +28,7 @@ Partial Public Class FrmMain
                 [module].InvoiceProfile = VelratoWorkspaceInvoiceProfile.CreatePurchases()
                 [module].ModuleDefinition = definition
                 [module].WorkspaceRibbonCommands = commands
-                [module].CanViewAmounts = SilaSalesWorkspaceDataService.CanCurrentUserViewAmounts()
+                [module].CanViewAmounts = VelratoSalesWorkspaceDataService.CanCurrentUserViewAmounts()
                 [module].CanOpenReport = CanUseWorkspaceRibbonButton(BarFatoraHaraka)
                 [module].ReportSvgImage = BarFatoraHaraka.ImageOptions.SvgImage
                 [module].ReportCaption = BarFatoraHaraka.Caption
@@ -56,7 +56,7 @@ Partial Public Class FrmMain
                 [module].InvoiceProfile = VelratoWorkspaceInvoiceProfile.CreateStockDocuments()
                 [module].ModuleDefinition = definition
                 [module].WorkspaceRibbonCommands = commands
-                [module].CanViewAmounts = SilaSalesWorkspaceDataService.CanCurrentUserViewAmounts()
+                [module].CanViewAmounts = VelratoSalesWorkspaceDataService.CanCurrentUserViewAmounts()
                 ' Reports are off here and no ReportRequested handler is attached, so both must
                 ' change together if a report is added.
                 [module].CanOpenReport = False
@@ -104,7 +104,7 @@ Partial Public Class FrmMain
                 Dim [module] As New FrmWorkspaceManufacturing()
                 [module].ModuleDefinition = definition
                 [module].WorkspaceRibbonCommands = commands
-                [module].CanViewAmounts = SilaSalesWorkspaceDataService.CanCurrentUserViewAmounts()
+                [module].CanViewAmounts = VelratoSalesWorkspaceDataService.CanCurrentUserViewAmounts()
                 AddHandler [module].DocumentRequested, AddressOf FrmWorkspaceFatoraDocumentRequested
                 AddHandler [module].CommandRequested, AddressOf FrmWorkspaceCommandRequested
 

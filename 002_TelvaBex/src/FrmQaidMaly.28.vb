@@ -146,7 +146,7 @@ Partial Public Class FrmQaidMaly
             GridView1.RefreshData()
             Return True
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "FrmQaidMaly.SaveLineOrder", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "FrmQaidMaly.SaveLineOrder", "", Nothing)
             If sqlWriteStarted Then _qaidKnownSaveNeedsReload = True
             result = VelratoQaidLineSaveResult.Failure("", "", If(sqlWriteStarted,
                                                                "COMMIT_OUTCOME_UNKNOWN",
@@ -212,7 +212,7 @@ Partial Public Class FrmQaidMaly
                 Try
                     _qaidQuickBook = New SilaQaidLineBook()
                     _qaidQuickState = New SilaQaidEntryCoordinator()
-                    Dim connectionString As String = SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
+                    Dim connectionString As String = VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing)
                     _qaidQuickWriter = New SilaQaidLineSqlWriter(connectionString, CLng(DocumentType_Sheet))
                     _qaidQuickSaver = New SilaQaidLineSaveCoordinator(_qaidQuickWriter)
                     _qaidQuickFirstLineCommitter = New SilaQaidFirstLineCommitService(connectionString)
@@ -331,7 +331,7 @@ Partial Public Class FrmQaidMaly
         If QaidColumnAvailable(colGarmetraAmalHarakaType) Then list.Add(colGarmetraAmalHarakaType)
         list.Add(colLineDate)
         If SilaDimensionUi.ProjectsEnabled() Then
-            If Not SilaProjectSettings.IsRequiredCached() Then
+            If Not VelratoProjectSettings.IsRequiredCached() Then
                 list.Add(colProjectName)
             End If
             If SilaDimensionUi.ProjectItemsReady() AndAlso
@@ -359,7 +359,7 @@ Partial Public Class FrmQaidMaly
         _qaidColumnPrefsLoaded = True
         _qaidPrefsNeedMigration = False
         Try
-            Dim values = SilaUserScreenOptionService.Load(SilaFinancialStatementsSchemaService.ResolveConnectionString(Nothing),
+            Dim values = SilaUserScreenOptionService.Load(VelratoFinancialStatementsSchemaService.ResolveConnectionString(Nothing),
                                                           MedicalClinicalSql.UserNo(), "FrmQaidMaly")
             Dim raw As String = Nothing
             If values IsNot Nothing AndAlso values.TryGetValue("QuickGrid.OptionalColumns", raw) Then
@@ -448,7 +448,7 @@ Partial Public Class FrmQaidMaly
 
     Friend Function QaidSubLedgerLayoutActive() As Boolean
         Return _qaidQuickGridEnabled AndAlso
-               SilaPartyLinkService.Active()
+               VelratoPartyLinkService.Active()
     End Function
 
     Private Function QaidSubLedgerManagedColumns() As GridColumn()

@@ -464,7 +464,7 @@ Partial Public Class FrmQaidMaly
                                                             .CanEditLine = canEdit,
                                                             .AllowCostCenter = Not TreeCostName.ReadOnly,
                                                             .AllowWorkOrder = GarmetraAmalName.Enabled AndAlso Not GarmetraAmalName.ReadOnly,
-                                                            .ShowProject = colProjectName.Visible OrElse VelratoDimensionUi.ProjectsEnabled(),
+                                                            .ShowProject = colProjectName.Visible OrElse SilaDimensionUi.ProjectsEnabled(),
                                                             .AllowProject = QaidProjectName.Enabled AndAlso Not QaidProjectName.ReadOnly,
                                                             .BranchText = If(BranchName.Visible, BranchName.Text.Trim, "")}
                 options.ShowDialog(Me)

@@ -47,7 +47,7 @@ Partial Public Class FrmQaidMaly
             costCenterRequired = False
         End Try
 
-        Dim projectReq As Boolean = SilaProjectSettings.IsRequiredCached()
+        Dim projectReq As Boolean = VelratoProjectSettings.IsRequiredCached()
         Return New VelratoQaidLineValidationContext With {
             .DefaultCurrencyID = QaidQuickDefaultCurrencyID(),
             .DefaultCurrencyName = QaidQuickDefaultCurrencyName(),
@@ -225,7 +225,7 @@ Partial Public Class FrmQaidMaly
             Try
                 loaded = _qaidQuickWriter.LoadLines(currentQaidID)
             Catch retryEx As Exception
-                SilaFailureDiagnostics.Capture(retryEx, "FrmQaidMaly.ReloadPersisted", "", Nothing)
+                VelratoFailureDiagnostics.Capture(retryEx, "FrmQaidMaly.ReloadPersisted", "", Nothing)
                 QaidQuickShowLoadFailed(_qaidQuickLoadVersion, currentQaidID, focusedRowIDNumber, False)
                 Return
             End Try
@@ -390,11 +390,11 @@ Partial Public Class FrmQaidMaly
         ' An untouched row is treated as empty and is never saved or validated.
         If Not line.HasStarted Then Return VelratoQaidLineSaveResult.EmptyResult()
 
-        SilaQaidLineValidator.ApplyDefaultNote(line, QaidNote.Text)
+        VelratoQaidLineValidator.ApplyDefaultNote(line, QaidNote.Text)
         QaidQuickPopulateDocumentFields(line)
         Dim validationContext As VelratoQaidLineValidationContext = QaidQuickValidationContext()
-        SilaQaidLineValidator.Normalize(line, validationContext)
-        Dim validation As VelratoQaidLineValidationResult = SilaQaidLineValidator.Validate(line, validationContext)
+        VelratoQaidLineValidator.Normalize(line, validationContext)
+        Dim validation As VelratoQaidLineValidationResult = VelratoQaidLineValidator.Validate(line, validationContext)
         If validation.State = SilaQaidLineValidationState.Empty Then Return VelratoQaidLineSaveResult.EmptyResult()
         If validation.State <> SilaQaidLineValidationState.Valid Then
             Dim incomplete As VelratoQaidLineSaveResult = VelratoQaidLineSaveResult.Incomplete(validation)

@@ -376,7 +376,7 @@ Partial Public Class FrmQaidMaly
             If column Is colCurrma AndAlso line.Currma <> 0 Then line.Currda = 0
             If column Is colCurrda AndAlso line.Currda <> 0 Then line.Currma = 0
             If column Is colCurrma OrElse column Is colCurrda OrElse column Is colCurrSarf OrElse column Is colma OrElse column Is colda Then
-                SilaQaidLineValidator.Normalize(line, QaidQuickValidationContext())
+                VelratoQaidLineValidator.Normalize(line, QaidQuickValidationContext())
                 QaidQuickRefreshTotals()
             End If
         Finally

@@ -128,7 +128,7 @@ Partial Public Class FrmQaidMaly
             If draft IsNot Nothing Then
                 ' Validation is used only to choose which column gets focus, falling back to
                 ' colCurrma.
-                Dim validation = SilaQaidLineValidator.Validate(draft, QaidQuickValidationContext())
+                Dim validation = VelratoQaidLineValidator.Validate(draft, QaidQuickValidationContext())
                 QaidQuickFocusLine(draft, QaidQuickColumn(validation.FocusField, colCurrma), True)
             End If
             Return True

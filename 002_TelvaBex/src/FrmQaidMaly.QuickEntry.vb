@@ -266,7 +266,7 @@ Partial Public Class FrmQaidMaly
 
             ' Runs even after a cancelled pick, so amounts are re-normalized against the current
             ' rate either way.
-            SilaQaidLineValidator.Normalize(line, QaidQuickValidationContext())
+            VelratoQaidLineValidator.Normalize(line, QaidQuickValidationContext())
         End Sub
 
         Private Sub QaidQuickSelectWorkOrder(line As VelratoQaidLineDraft)
@@ -426,7 +426,7 @@ Partial Public Class FrmQaidMaly
                 line.Currda = 0D
             End If
 
-            SilaQaidLineValidator.Normalize(line, QaidQuickValidationContext())
+            VelratoQaidLineValidator.Normalize(line, QaidQuickValidationContext())
             QaidQuickRefreshTotals()
             ' Focus falls back to the first amount column when no column was focused.
             QaidQuickFocusLine(line, If(column, colCurrma), True)

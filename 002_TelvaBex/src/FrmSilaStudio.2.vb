@@ -280,7 +280,7 @@ Partial Public Class FrmSilaStudio
                 ParamsView.RefreshData()
             End Using
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "SilaStudio.FilterChoice", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "SilaStudio.FilterChoice", "", Nothing)
             Status("لم تُفتح قائمة الاختيار. أعد المحاولة.")
         End Try
     End Sub
@@ -334,7 +334,7 @@ Partial Public Class FrmSilaStudio
         If busy Then Return
         Try
             Using form As New FrmSilaStudioTemplates()
-                SilaFormPlacement.CenterOnOwner(form, Me, False)
+                VelratoFormPlacement.CenterOnOwner(form, Me, False)
                 form.ShowDialog(Me)
             End Using
         Catch ex As Exception

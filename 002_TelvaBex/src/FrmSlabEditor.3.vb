@@ -26,11 +26,11 @@ Partial Public Class FrmSlabEditor
     Private Sub FrmSlabEditor_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Only the length box gets the tint, 18% of the way from the window colour to the success
         ' colour, so the first entry field stands out.
-        SilaWorkspaceThemeHelper.ApplySemanticBackground(
+        VelratoWorkspaceThemeHelper.ApplySemanticBackground(
             LengthEditor,
-            SilaWorkspaceThemeHelper.Blend(
-                SilaWorkspaceThemeHelper.WindowColor,
-                SilaWorkspaceThemeHelper.SuccessColor,
+            VelratoWorkspaceThemeHelper.Blend(
+                VelratoWorkspaceThemeHelper.WindowColor,
+                VelratoWorkspaceThemeHelper.SuccessColor,
                 0.18F))
     End Sub
 
@@ -240,7 +240,7 @@ Partial Public Class FrmSlabEditor
     ''' </summary>
     Private Function AllowMutation(deleting As Boolean) As Boolean
         If FrmItem.IsItemChildMutationAllowed(
-            SilaWorkspaceAuthorizationService.CurrentUserNumber(),
+            VelratoWorkspaceAuthorizationService.CurrentUserNumber(),
             UserDr,
             deleting) Then
             Return True

@@ -5,7 +5,7 @@ Partial Public Class FrmTarkeba
     Inherits DevExpress.XtraEditors.XtraForm
 
     Private Sub EnsureItemPickerEditors()
-        SilaItemPickerEditorSupport.Attach(
+        VelratoItemPickerEditorSupport.Attach(
             MontajName,
             Sub() If BtnSearch.Enabled Then btn_Search_Click(BtnSearch, EventArgs.Empty),
             AddressOf ClearRecipeItemPicker)
@@ -44,7 +44,7 @@ Partial Public Class FrmTarkeba
     End Sub
 
     Private Sub EditTemplateExpenseLines(sender As Object, e As EventArgs)
-        If Not FrmItem.IsItemChildMutationAllowed(SilaWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False) Then
+        If Not FrmItem.IsItemChildMutationAllowed(VelratoWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False) Then
             XtraMessageBox.Show(Me, "ليس لديك صلاحية تنفيذ العملية.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return
         End If
@@ -58,7 +58,7 @@ Partial Public Class FrmTarkeba
 
         Try
             Dim connectionString As String = OBJ.SQLconn.ConnectionString
-            Dim templateLines As List(Of VelratoInvoiceExpenseLine) = SilaInvoiceExpenseService.LoadTemplate(connectionString, productId)
+            Dim templateLines As List(Of VelratoInvoiceExpenseLine) = VelratoInvoiceExpenseService.LoadTemplate(connectionString, productId)
             Using editor As New FrmInvoiceExpenseEditor(connectionString, templateLines, True)
                 If editor.ShowDialog(Me) <> DialogResult.OK Then Return
                 ' Saves only if the same product and connection are still current after the dialog
@@ -68,7 +68,7 @@ Partial Public Class FrmTarkeba
                     Return
                 End If
 
-                SilaInvoiceExpenseService.SaveTemplate(
+                VelratoInvoiceExpenseService.SaveTemplate(
                     connectionString,
                     productId,
                     editor.ExpenseLines,
@@ -230,7 +230,7 @@ Partial Public Class FrmTarkeba
 
     Private Sub BtnSave_Click(sender As Object, e As EventArgs) Handles BtnSave.Click
 
-        If Not FrmItem.IsItemChildMutationAllowed(SilaWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False) Then
+        If Not FrmItem.IsItemChildMutationAllowed(VelratoWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, False) Then
             XtraMessageBox.Show("ليس لديك صلاحية تنفيذ العملية.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If
@@ -306,7 +306,7 @@ Partial Public Class FrmTarkeba
     Private Sub BtnDelete_Click(sender As Object, e As EventArgs) Handles BtnDelete.Click
         ' Delete checks permission with the last argument True, while save and expense editing
         ' pass False.
-        If Not FrmItem.IsItemChildMutationAllowed(SilaWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, True) Then
+        If Not FrmItem.IsItemChildMutationAllowed(VelratoWorkspaceAuthorizationService.CurrentUserNumber(), UserDr, True) Then
             XtraMessageBox.Show("ليس لديك صلاحية تنفيذ العملية.", "الصلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
         End If

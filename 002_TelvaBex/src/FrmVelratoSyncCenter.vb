@@ -115,7 +115,7 @@ Partial Public Class FrmVelratoSyncCenter
         UpdateApproveRail(True)
         'The documents are approved in the order of their date; when that
         'order cannot be read, the awaiting order stands.
-        Dim ordered = VelratoWebSyncCenterService.OrderAwaitingRows(
+        Dim ordered = SilaWebSyncCenterService.OrderAwaitingRows(
             targets.Where(Function(r) RowId(r) <> Guid.Empty))
         ' Date ordering needs the live service, a connection and at least two documents. Otherwise
         ' the awaiting order is used as it stands.
@@ -126,7 +126,7 @@ Partial Public Class FrmVelratoSyncCenter
                 Dim ids = ordered.Select(Function(r) RowId(r)).ToList()
                 'Runs off the screen thread.
                 Dim order = Await Task.Run(Function()
-                                               Return VelratoWebSyncCenterService.OrderForApproval(service, ids)
+                                               Return SilaWebSyncCenterService.OrderForApproval(service, ids)
                                            End Function)
 
                 Dim positions As New Dictionary(Of Guid, DataRow)
@@ -179,7 +179,7 @@ Partial Public Class FrmVelratoSyncCenter
                     ' code text is used only when the note is empty.
                     Dim reason As String = If(outcome Is Nothing, "", outcome.Note)
                     If reason = "" Then
-                        reason = VelratoWebSyncCenterService.BatchRefusalText(If(outcome Is Nothing, "", outcome.Code))
+                        reason = SilaWebSyncCenterService.BatchRefusalText(If(outcome Is Nothing, "", outcome.Code))
                     End If
                     _batchReasons(documentId) = reason
                 End If

@@ -118,7 +118,7 @@ Partial Public Class FrmWhatsAppCenter
             If status.Status = SilaWhatsAppSessionStatus.Connected Then
                 RefreshConnectionStatus()
                 ' This runs on every Connected tick, so EnsureStarted is called repeatedly.
-                Dim workerStart = SilaWhatsAppApplicationWorkerHost.EnsureStarted()
+                Dim workerStart = VelratoWhatsAppApplicationWorkerHost.EnsureStarted()
                 If Not workerStart.IsRunning Then SetStatus(workerStart.UserMessageArabic)
             End If
         Catch _e As OperationCanceledException

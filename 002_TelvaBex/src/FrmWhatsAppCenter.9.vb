@@ -274,7 +274,7 @@ Partial Public Class FrmWhatsAppCenter
     Private Sub RefreshTemplatesAndRules()
         ' This returns silently for non-administrators. The button handlers call
         ' VerifyAdministrator first.
-        If Not VelratoWorkspaceEffectiveAccessPolicy.IsAdministrator(_authenticatedUserNumber) OrElse _runtime Is Nothing Then
+        If Not SilaWorkspaceEffectiveAccessPolicy.IsAdministrator(_authenticatedUserNumber) OrElse _runtime Is Nothing Then
             Return
         End If
 

@@ -68,7 +68,7 @@ Public Class FrmWorkspaceForeignCurrency
     ''' a changed selection yields a different key.
     ''' </summary>
     Private Sub ScheduleIdleAutoLoad()
-        If Not SilaWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
+        If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
            SilaWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceIdleAutoLoadHealthState.Healthy Then
             moduleDashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
             Return
@@ -205,11 +205,11 @@ Public Class FrmWorkspaceForeignCurrency
     End Sub
 
     Private Sub ApplyWorkspaceTheme()
-        Appearance.BackColor = SilaWorkspaceThemeHelper.ControlColor
+        Appearance.BackColor = VelratoWorkspaceThemeHelper.ControlColor
         Appearance.Options.UseBackColor = True
-        workspaceRibbonSurface.Appearance.BackColor = SilaWorkspaceThemeHelper.WindowColor
+        workspaceRibbonSurface.Appearance.BackColor = VelratoWorkspaceThemeHelper.WindowColor
         workspaceRibbonSurface.Appearance.Options.UseBackColor = True
-        moduleDashboard.Appearance.BackColor = SilaWorkspaceThemeHelper.ControlColor
+        moduleDashboard.Appearance.BackColor = VelratoWorkspaceThemeHelper.ControlColor
         moduleDashboard.Appearance.Options.UseBackColor = True
     End Sub
 
@@ -226,7 +226,7 @@ Public Class FrmWorkspaceForeignCurrency
         If ModuleDefinition Is Nothing Then Return
         Text = ModuleDefinition.Caption
         ApplyWorkspaceAuthorization()
-        moduleDashboard.InitializeDashboard(ModuleDefinition.Caption, SilaWorkspaceThemeHelper.PrimaryColor, CanViewAmounts)
+        moduleDashboard.InitializeDashboard(ModuleDefinition.Caption, VelratoWorkspaceThemeHelper.PrimaryColor, CanViewAmounts)
         ApplyDashboardAccessState()
         BindDisplayedModule(ModuleDefinition)
         BeginReferenceLoad()
@@ -702,8 +702,8 @@ Public Class FrmWorkspaceForeignCurrency
         If _closing OrElse IsDisposed OrElse Disposing OrElse Not _referenceLoadGate.TryBegin() Then Return
         Dim loadVersion As Integer = _dynamicRibbonManager.BeginLoad(Nothing)
         Try
-            Dim sheetsTask As Task(Of DataTable) = SilaWorkspaceReferenceCache.LoadAllowedSheetsAsync(New Integer() {19, 20}, _lifetimeCancellation.Token)
-            Dim namesTask As Task(Of DataTable) = SilaWorkspaceReferenceCache.LoadDocumentTypeNamesAsync(New Integer() {19, 20}, _lifetimeCancellation.Token)
+            Dim sheetsTask As Task(Of DataTable) = VelratoWorkspaceReferenceCache.LoadAllowedSheetsAsync(New Integer() {19, 20}, _lifetimeCancellation.Token)
+            Dim namesTask As Task(Of DataTable) = VelratoWorkspaceReferenceCache.LoadDocumentTypeNamesAsync(New Integer() {19, 20}, _lifetimeCancellation.Token)
             Await Task.WhenAll(sheetsTask, namesTask)
             ' A result that arrives after closing or after a newer ribbon load has started is
             ' discarded. A retry is posted instead.
@@ -745,7 +745,7 @@ Public Class FrmWorkspaceForeignCurrency
             _referenceLoadGate.MarkFailed()
             If _lifetimeCancellation.IsCancellationRequested OrElse IsDisposed OrElse Disposing Then Return
             moduleDashboard.ShowError("تعذر تحميل إدارة العملات الأجنبية: " & ex.Message)
-            myWork.ShowNotice("تعذر تحميل دفاتر العملات الأجنبية. " & SilaFailureDiagnostics.CustomerMessage(ex.Message, "أعد المحاولة."), True)
+            myWork.ShowNotice("تعذر تحميل دفاتر العملات الأجنبية. " & VelratoFailureDiagnostics.CustomerMessage(ex.Message, "أعد المحاولة."), True)
         End Try
     End Sub
 

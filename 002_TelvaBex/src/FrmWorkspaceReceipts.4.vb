@@ -87,7 +87,7 @@ Partial Public Class FrmWorkspaceReceipts
                     Return Await ReceiptWorkspaceDashboardDataLoader.LoadAnalyticsAsync(Me._documentModuleService, context, tokenValue).ConfigureAwait(True)
                 End Function,
                 token,
-                VelratoWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "analytics", context),
+                SilaWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "analytics", context),
                 False,
                 "analytics")
             ' Awaiting lets a newer load, a date change or form disposal happen first, so the

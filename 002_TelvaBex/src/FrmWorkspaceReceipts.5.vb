@@ -30,7 +30,7 @@ Partial Public Class FrmWorkspaceReceipts
                 Me.SchedulerModuleKey,
                 Function(token) Me._workspaceService.GetMovementPageAsync(context, token),
                 cancellationToken,
-                VelratoWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "movement", context),
+                SilaWorkspaceAnalyticsSnapshotCache.BuildKey(Me.SchedulerModuleKey, "movement", context),
                 False,
                 "movement")
             ' The await can outlive this request, so the page is dropped if it was cancelled, a

@@ -115,7 +115,7 @@ Partial Public Class FrmWorkspaceSales
     Private Sub ScheduleIdleAutoLoad()
         ' When auto load is turned off or the coordinator is unhealthy, the dashboard asks for a
         ' manual refresh instead.
-        If Not SilaWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
+        If Not VelratoWorkspacePerformanceOptions.AutoLoadAnalytics OrElse
            SilaWorkspaceIdleAutoLoadCoordinator.HealthState <> SilaWorkspaceModuleHealthState.Healthy Then
             dashboard.ShowFirstLoadOnDemand("التحميل التلقائي متوقف على هذا الجهاز. اضغط تحديث لعرض بيانات آخر 7 أيام.")
             Return
@@ -199,7 +199,7 @@ Partial Public Class FrmWorkspaceSales
         Dim mode = If(InvoiceProfile Is Nothing, _
                       VelratoWorkspaceRibbonPresentationMode.DocumentTypePages, _
                       InvoiceProfile.RibbonPresentationMode)
-        SilaWorkspaceRibbonLayoutPolicy.Apply(ribbonSalesCommands, pnlRibbonHost, mode)
+        VelratoWorkspaceRibbonLayoutPolicy.Apply(ribbonSalesCommands, pnlRibbonHost, mode)
     End Sub
 
     Private Sub FrmWorkspaceSales_Activated(sender As Object, e As EventArgs) Handles Me.Activated

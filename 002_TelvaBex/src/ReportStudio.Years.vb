@@ -279,7 +279,7 @@ Friend NotInheritable Class SilaReportStudioYears
         Catch ex As OperationCanceledException
             Throw
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ReportStudio.Years", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ReportStudio.Years", "", Nothing)
             Return SilaReportProviderResult.Failed(SilaReportProviderState.Unavailable,
                                                   "تعذر جمع بيانات السنوات المؤرشفة.")
         End Try

@@ -84,7 +84,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
             "CASE WHEN ISNULL(f.DocumentWait,0)=1 THEN N'" & PendingStatusText & "' WHEN ISNULL(f.FatoraType,0)=2 THEN N'" & ReservedStatusText & "' ELSE N'" & ApprovedStatusText & "' END AS StatusText, " &
             "CASE WHEN " & pendingCondition & " THEN " & PendingStatusKind.ToString(CultureInfo.InvariantCulture) & " ELSE " & ApprovedStatusKind.ToString(CultureInfo.InvariantCulture) & " END AS StatusKind " &
             "FROM TblFatora f JOIN TblSheet s ON s.SheetID=f.DocumentType LEFT JOIN TblTree t ON t.TreeID=f.TreeID " &
-            "WHERE" & SilaSalesWorkspaceDataService.BuildScopedDocumentFilter("f", "s", " AND f.DocumentDate>=@MyWorkFromDate", "s.DocumentType IN (" & typesText & ")") & " AND f.SaveUser=" & userNo.ToString(CultureInfo.InvariantCulture) & " " &
+            "WHERE" & VelratoSalesWorkspaceDataService.BuildScopedDocumentFilter("f", "s", " AND f.DocumentDate>=@MyWorkFromDate", "s.DocumentType IN (" & typesText & ")") & " AND f.SaveUser=" & userNo.ToString(CultureInfo.InvariantCulture) & " " &
             "ORDER BY CASE WHEN " & pendingCondition & " THEN 0 ELSE 1 END,f.DocumentDate DESC,f.FatoraID DESC"
     End Function
 
@@ -259,7 +259,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
             Where(Function(value) value > 0).
             Distinct().
             ToArray())
-        Dim userNo As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNo As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         ' No positive types or a negative user number returns an empty result without querying.
         ' User number 0 is still queried.
         If types.Length = 0 OrElse userNo < 0 Then
@@ -279,11 +279,11 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
            kpiContext.DocumentType > 0 AndAlso
            types.Contains(kpiContext.DocumentType) Then
             metricContext = CreateMetricsContext(kpiContext, canViewAmounts)
-            metricsSql = SilaSalesWorkspaceDataService.BuildWorkspaceMetricsQuery(metricContext)
+            metricsSql = VelratoSalesWorkspaceDataService.BuildWorkspaceMetricsQuery(metricContext)
         End If
 
         If metricsSql.Length = 0 Then
-            Dim documentsOnlySet As DataSet = Await SilaReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
+            Dim documentsOnlySet As DataSet = Await VelratoReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
                 {documentsSql},
                 {fromDate},
                 45,
@@ -294,11 +294,11 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
 
         ' Documents and invoice metrics execute together. If the metrics batch
         ' fails, fall back to documents-only instead of hiding useful rows.
-        Dim batchParameters As New List(Of SqlParameter)(SilaSalesWorkspaceDataService.WorkspaceMetricParameters(metricContext))
+        Dim batchParameters As New List(Of SqlParameter)(VelratoSalesWorkspaceDataService.WorkspaceMetricParameters(metricContext))
         batchParameters.Add(fromDate)
         Dim dataSet As DataSet
         Try
-            dataSet = Await SilaReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
+            dataSet = Await VelratoReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
                 {documentsSql, metricsSql},
                 batchParameters,
                 45,
@@ -310,7 +310,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
         End Try
 
         If dataSet Is Nothing Then
-            Dim fallbackSet As DataSet = Await SilaReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
+            Dim fallbackSet As DataSet = Await VelratoReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
                 {documentsSql},
                 {fromDate},
                 45,
@@ -325,7 +325,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
         ' set only when at least one tile survives selection.
         If metricsTable.Rows.Count > 0 Then
             result.Kpis = SelectKpis(
-                SilaSalesWorkspaceDataService.ReadWorkspaceMetrics(metricContext, metricsTable.Rows(0)),
+                VelratoSalesWorkspaceDataService.ReadWorkspaceMetrics(metricContext, metricsTable.Rows(0)),
                 metricContext,
                 canViewAmounts)
             If result.Kpis.Count > 0 Then
@@ -346,7 +346,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
             Where(Function(value) value > 0 AndAlso value <> 11 AndAlso value <> 1011).
             Distinct().
             ToArray())
-        Dim userNo As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNo As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         If types.Length = 0 OrElse userNo < 0 Then
             Return result
         End If
@@ -384,7 +384,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
         cancellationToken As CancellationToken,
         Optional kpiContext As SilaWorkspaceDashboardContext = Nothing) As Task(Of VelratoWorkspaceMyWorkResult)
         Dim result As New VelratoWorkspaceMyWorkResult()
-        Dim userNo As Long = SilaWorkspaceAuthorizationService.CurrentUserNumber()
+        Dim userNo As Long = VelratoWorkspaceAuthorizationService.CurrentUserNumber()
         If userNo < 0 Then
             Return result
         End If
@@ -438,7 +438,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
                 If(metricParameters, Enumerable.Empty(Of SqlParameter)()))
             batchParameters.Add(fromDate)
             Try
-                dataSet = Await SilaReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
+                dataSet = Await VelratoReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
                     {documentsSql, metricsSql},
                     batchParameters,
                     45,
@@ -456,7 +456,7 @@ Public NotInheritable Class SilaWorkspaceMyWorkDataService
             Dim fallbackFromDate As New SqlParameter("@MyWorkFromDate", SqlDbType.DateTime) With {
                 .Value = Date.Today.AddDays(-DocumentWindowDays)
             }
-            dataSet = Await SilaReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
+            dataSet = Await VelratoReadOnlyDataLoader.ExecuteParameterizedDataSetBatchAsync(
                 {documentsSql},
                 {fallbackFromDate},
                 45,

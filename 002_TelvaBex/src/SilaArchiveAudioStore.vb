@@ -49,8 +49,8 @@ Public NotInheritable Class SilaArchiveAudioStore
     ''' FileID.
     ''' </summary>
     Friend Shared Function Receipt(c As SqlConnection, tx As SqlTransaction, draft As VelratoAudioDraft) As Long
-        Using lockCmd = SilaArchiveSql.ArchiveCommand(c, tx, "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource=@key,@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=15000; IF @r<0 THROW 51000,N'طلب التسجيل مشغول',1;", "@key", "Sila:AudioSave:" & draft.RequestID.ToString("N")) : lockCmd.ExecuteNonQuery() : End Using
-        Using cmd = SilaArchiveSql.ArchiveCommand(c, tx, "SELECT StorageKind,FileID,SaveUser,ContentHash,DocumentID,DocumentType,ServiceID FROM dbo.TblArchiveAudio WHERE RequestID=@request", "@request", draft.RequestID)
+        Using lockCmd = VelratoArchiveSql.ArchiveCommand(c, tx, "DECLARE @r int; EXEC @r=sys.sp_getapplock @Resource=@key,@LockMode='Exclusive',@LockOwner='Transaction',@LockTimeout=15000; IF @r<0 THROW 51000,N'طلب التسجيل مشغول',1;", "@key", "Sila:AudioSave:" & draft.RequestID.ToString("N")) : lockCmd.ExecuteNonQuery() : End Using
+        Using cmd = VelratoArchiveSql.ArchiveCommand(c, tx, "SELECT StorageKind,FileID,SaveUser,ContentHash,DocumentID,DocumentType,ServiceID FROM dbo.TblArchiveAudio WHERE RequestID=@request", "@request", draft.RequestID)
             Using reader = cmd.ExecuteReader()
                 If Not reader.Read Then Return 0L
                 ' A repeat save counts as the same request only if storage, user, document,
@@ -69,10 +69,10 @@ Public NotInheritable Class SilaArchiveAudioStore
         If draft.SessionGuard IsNot Nothing Then draft.SessionGuard()
         ' RevisionID is always Guid.Empty, so each storage kind and file can have only one audio
         ' row.
-        Using cmd = SilaArchiveSql.ArchiveCommand(c, tx, "INSERT dbo.TblArchiveAudio(StorageKind,FileID,RevisionID,RequestID,DocumentID,DocumentType,ServiceID,DurationSeconds,Format,RecordedAt,SaveUser,ContentHash) VALUES(@storage,@file,@revision,@request,@doc,@kind,@service,@duration,N'AAC/M4A 48k mono 96k',@recorded,@user,@hash)", "@storage", draft.Storage, "@file", id, "@revision", Guid.Empty, "@request", draft.RequestID, "@doc", draft.DocumentID, "@kind", draft.DocumentType, "@service", draft.ServiceID, "@duration", draft.Seconds, "@recorded", draft.RecordedAt, "@user", draft.UserID, "@hash", Hash(draft.AudioPath))
+        Using cmd = VelratoArchiveSql.ArchiveCommand(c, tx, "INSERT dbo.TblArchiveAudio(StorageKind,FileID,RevisionID,RequestID,DocumentID,DocumentType,ServiceID,DurationSeconds,Format,RecordedAt,SaveUser,ContentHash) VALUES(@storage,@file,@revision,@request,@doc,@kind,@service,@duration,N'AAC/M4A 48k mono 96k',@recorded,@user,@hash)", "@storage", draft.Storage, "@file", id, "@revision", Guid.Empty, "@request", draft.RequestID, "@doc", draft.DocumentID, "@kind", draft.DocumentType, "@service", draft.ServiceID, "@duration", draft.Seconds, "@recorded", draft.RecordedAt, "@user", draft.UserID, "@hash", Hash(draft.AudioPath))
             cmd.ExecuteNonQuery()
         End Using
-        Using meta = SilaArchiveSql.ArchiveCommand(c, tx, "INSERT dbo.TblArchiveFileMetadata(StorageKind,FileID,Title,Description,NormalizedText,EditUser) VALUES(@storage,@file,@title,@description,@normalized,@user)", "@storage", draft.Storage, "@file", id, "@title", draft.Title.Trim(), "@description", draft.Description, "@normalized", SilaArchiveSearchText.Normalize(draft.Title & " " & draft.Description), "@user", draft.UserID) : meta.ExecuteNonQuery() : End Using
+        Using meta = VelratoArchiveSql.ArchiveCommand(c, tx, "INSERT dbo.TblArchiveFileMetadata(StorageKind,FileID,Title,Description,NormalizedText,EditUser) VALUES(@storage,@file,@title,@description,@normalized,@user)", "@storage", draft.Storage, "@file", id, "@title", draft.Title.Trim(), "@description", draft.Description, "@normalized", VelratoArchiveSearchText.Normalize(draft.Title & " " & draft.Description), "@user", draft.UserID) : meta.ExecuteNonQuery() : End Using
     End Sub
 
     Public Shared Function SaveRecording(store As SilaArchiveStore, draft As VelratoAudioDraft, Optional service As MedicalServiceContext = Nothing) As Long

@@ -47,17 +47,17 @@ Public Class SilaArchivePrincipal
     UserID = user : license = licensing
     ' User 0 skips every lookup, so userRow and groupRow stay Nothing.
     If user = 0L Then Return
-    Dim users = SilaArchiveSql.ArchiveTable(c, tx, "SELECT * FROM dbo.TblUser WHERE UserNo=@user", "@user", user)
+    Dim users = VelratoArchiveSql.ArchiveTable(c, tx, "SELECT * FROM dbo.TblUser WHERE UserNo=@user", "@user", user)
     ' The user number must match exactly one row. GroupNo is read with -1 as the fallback.
     If users.Rows.Count <> 1 Then Throw New UnauthorizedAccessException("المستخدم لم يعد متاحًا.")
-    userRow = users.Rows(0) : GroupID = SilaArchiveSql.ArchiveNumber(userRow, "GroupNo", -1L)
+    userRow = users.Rows(0) : GroupID = VelratoArchiveSql.ArchiveNumber(userRow, "GroupNo", -1L)
     ' The group must also match exactly one security row, or access is refused.
-    Dim groups = SilaArchiveSql.ArchiveTable(c, tx, "SELECT * FROM dbo.TblSecurity WHERE GroupNo=@group", "@group", GroupID)
+    Dim groups = VelratoArchiveSql.ArchiveTable(c, tx, "SELECT * FROM dbo.TblSecurity WHERE GroupNo=@group", "@group", GroupID)
     If groups.Rows.Count <> 1 Then Throw New UnauthorizedAccessException("مجموعة الصلاحيات غير متاحة.")
     groupRow = groups.Rows(0)
     ' A subject is built only for a user other than the current session user. Otherwise Nothing
     ' goes to the evaluator.
-    If user <> SilaWorkspaceAuthorizationService.CurrentUserNumber() Then
+    If user <> VelratoWorkspaceAuthorizationService.CurrentUserNumber() Then
       subject = SilaPermissionSubject.ForUser(user, SilaPermissionDiagnostics.LoadLegacyRow(user, Nothing), SilaPermissionEvaluator.LoadSnapshot(user))
     End If
   End Sub
@@ -77,7 +77,7 @@ Public Class SilaArchivePrincipal
   Public Function Number(name As String) As Long
     ' The user row wins when it has the column. Otherwise the group row is read, with 0 as the
     ' fallback.
-    Return If(userRow IsNot Nothing AndAlso userRow.Table.Columns.Contains(name), SilaArchiveSql.ArchiveNumber(userRow, name, 0L), SilaArchiveSql.ArchiveNumber(groupRow, name, 0L))
+    Return If(userRow IsNot Nothing AndAlso userRow.Table.Columns.Contains(name), VelratoArchiveSql.ArchiveNumber(userRow, name, 0L), VelratoArchiveSql.ArchiveNumber(groupRow, name, 0L))
   End Function
 
   Public Function Permission(name As String) As Boolean

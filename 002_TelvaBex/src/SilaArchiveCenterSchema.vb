@@ -18,19 +18,19 @@ Public NotInheritable Class SilaArchiveCenterSchema
         For Each d In {"TblArchiveIndexJob", "TblArchiveFileMetadata", "TblArchiveAudio"}
             ' OBJECT_ID gives NULL for a missing table, so a table that Ensure has not created yet
             ' is skipped instead of failing the delete.
-            Using existing = SilaArchiveSql.ArchiveCommand(c, tx, "SELECT OBJECT_ID(@name,'U')", "@name", "dbo." & d)
+            Using existing = VelratoArchiveSql.ArchiveCommand(c, tx, "SELECT OBJECT_ID(@name,'U')", "@name", "dbo." & d)
                 If Convert.IsDBNull(existing.ExecuteScalar()) Then Continue For
             End Using
             ' Only the table names are built into the text, from the fixed list and the two-way
             ' choice above. Every caller value goes in as a parameter.
-            Using cmd = SilaArchiveSql.ArchiveCommand(c, tx, "DELETE d FROM dbo." & d & " d JOIN " & table & " f ON f.IDNumber=d.FileID WHERE d.StorageKind=@storage AND f.DocumentID=@doc AND f.DocumentType=@kind AND (@file=0 OR f.IDNumber=@file)", "@storage", storage, "@doc", doc, "@kind", kind, "@file", [file]) : cmd.ExecuteNonQuery() : End Using
+            Using cmd = VelratoArchiveSql.ArchiveCommand(c, tx, "DELETE d FROM dbo." & d & " d JOIN " & table & " f ON f.IDNumber=d.FileID WHERE d.StorageKind=@storage AND f.DocumentID=@doc AND f.DocumentType=@kind AND (@file=0 OR f.IDNumber=@file)", "@storage", storage, "@doc", doc, "@kind", kind, "@file", [file]) : cmd.ExecuteNonQuery() : End Using
         Next
         ' TblArchiveSourceLink has no StorageKind column and joins only to TblScanner, so it is
         ' cleared only for storage 0.
         If storage = 0 Then
-            Using existing = SilaArchiveSql.ArchiveCommand(c, tx, "SELECT OBJECT_ID('dbo.TblArchiveSourceLink','U')")
+            Using existing = VelratoArchiveSql.ArchiveCommand(c, tx, "SELECT OBJECT_ID('dbo.TblArchiveSourceLink','U')")
                 If Not Convert.IsDBNull(existing.ExecuteScalar()) Then
-                    Using cmd = SilaArchiveSql.ArchiveCommand(c, tx, "DELETE l FROM dbo.TblArchiveSourceLink l JOIN dbo.TblScanner f ON f.IDNumber=l.FileID WHERE f.DocumentID=@doc AND f.DocumentType=@kind AND (@file=0 OR f.IDNumber=@file)", "@doc", doc, "@kind", kind, "@file", [file]) : cmd.ExecuteNonQuery() : End Using
+                    Using cmd = VelratoArchiveSql.ArchiveCommand(c, tx, "DELETE l FROM dbo.TblArchiveSourceLink l JOIN dbo.TblScanner f ON f.IDNumber=l.FileID WHERE f.DocumentID=@doc AND f.DocumentType=@kind AND (@file=0 OR f.IDNumber=@file)", "@doc", doc, "@kind", kind, "@file", [file]) : cmd.ExecuteNonQuery() : End Using
                 End If
             End Using
         End If

@@ -23,7 +23,7 @@ Public NotInheritable Class SilaArchiveGeneralAccess
     End Function
 
     Public Shared Function AllowedFolders(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, user As SilaArchivePrincipal, right As SilaArchiveFolderRights) As DataTable
-        Return SilaArchiveSql.ArchiveTable(c, tx, AllowedFoldersSql(user, right), "@group", user.GroupID, "@right", CInt(right))
+        Return VelratoArchiveSql.ArchiveTable(c, tx, AllowedFoldersSql(user, right), "@group", user.GroupID, "@right", CInt(right))
     End Function
 
     Public Shared Sub Demand(c As SqlClient.SqlConnection, tx As SqlClient.SqlTransaction, user As SilaArchivePrincipal, folder As Long, right As SilaArchiveFolderRights)

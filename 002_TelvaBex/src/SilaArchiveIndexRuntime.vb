@@ -68,7 +68,7 @@ Public NotInheritable Class SilaArchiveIndexRuntime
 
     Private Shared Sub SetFailure(ByVal c As SqlClient.SqlConnection, ByVal job As Guid, ByVal owner As Guid, ByVal state As String, ByVal errorText As String)
         Try
-            Using command = SilaArchiveSql.ArchiveCommand(c, Nothing,
+            Using command = VelratoArchiveSql.ArchiveCommand(c, Nothing,
                 "UPDATE dbo.TblArchiveIndexJob SET State=@state,Error=@error,OwnerToken=NULL,LeaseUntil=NULL,UpdatedAt=SYSUTCDATETIME() WHERE JobID=@job AND OwnerToken=@owner AND State=N'Running'",
                 "@state", state, "@error", errorText, "@job", job, "@owner", owner)
                 command.ExecuteNonQuery()
@@ -91,7 +91,7 @@ Public NotInheritable Class SilaArchiveIndexRuntime
                     Dim claimHeld As Boolean
                     cancel.ThrowIfCancellationRequested()
                     store.Principal(connection, Nothing)
-                    Using requested = SilaArchiveSql.ArchiveCommand(connection, Nothing,
+                    Using requested = VelratoArchiveSql.ArchiveCommand(connection, Nothing,
                         "SELECT TOP(1) 1 FROM dbo.TblArchiveIndexJob WHERE RequestedBy=@user AND State IN(N'Queued',N'Running')", "@user", store.UserID)
                         If requested.ExecuteScalar() Is Nothing Then Exit Do
                     End Using
@@ -115,11 +115,11 @@ Public NotInheritable Class SilaArchiveIndexRuntime
                         ' whose lease was taken over cannot change the job.
                         Dim owner As Guid = Guid.NewGuid()
                         Using transaction = connection.BeginTransaction(IsolationLevel.ReadCommitted)
-                            Dim claimTable = SilaArchiveSql.ArchiveTable(connection, transaction,
+                            Dim claimTable = VelratoArchiveSql.ArchiveTable(connection, transaction,
                                 "SELECT TOP(1) * FROM dbo.TblArchiveIndexJob WITH(UPDLOCK,READPAST) WHERE RequestedBy=@user AND (State=N'Queued' OR (State=N'Running' AND LeaseUntil<SYSUTCDATETIME())) ORDER BY Priority DESC,RequestedAt", "@user", store.UserID)
                             If claimTable.Rows.Count > 0 Then
                                 claimed = claimTable.Rows(0)
-                                Using update = SilaArchiveSql.ArchiveCommand(connection, transaction,
+                                Using update = VelratoArchiveSql.ArchiveCommand(connection, transaction,
                                     "UPDATE dbo.TblArchiveIndexJob SET State=N'Running',OwnerToken=@owner,LeaseUntil=DATEADD(second,120,SYSUTCDATETIME()),UpdatedAt=SYSUTCDATETIME() WHERE JobID=@job",
                                     "@owner", owner, "@job", claimed("JobID"))
                                     update.ExecuteNonQuery()
@@ -173,7 +173,7 @@ Public NotInheritable Class SilaArchiveIndexRuntime
                 ' parts from different contents would mix.
                 If Not job.IsNull("ContentHash") AndAlso Not hash.SequenceEqual(CType(job("ContentHash"), Byte())) Then Throw New IOException("تغير محتوى الإصدار؛ ألغِ الطلب وأعد تجهيزه.")
                 Dim nextPart As Integer = CType(job("NextPart"), Integer)
-                Using h = SilaArchiveSql.ArchiveCommand(lease, Nothing, "UPDATE dbo.TblArchiveIndexJob SET ContentHash=@hash WHERE JobID=@job AND OwnerToken=@owner", "@hash", hash, "@job", jobID, "@owner", owner)
+                Using h = VelratoArchiveSql.ArchiveCommand(lease, Nothing, "UPDATE dbo.TblArchiveIndexJob SET ContentHash=@hash WHERE JobID=@job AND OwnerToken=@owner", "@hash", hash, "@job", jobID, "@owner", owner)
                     h.ExecuteNonQuery()
                 End Using
                 Dim response = Await ExtractAsync(path, nextPart, cancel, requireIdle).ConfigureAwait(False)
@@ -182,12 +182,12 @@ Public NotInheritable Class SilaArchiveIndexRuntime
                 Using transaction = lease.BeginTransaction(IsolationLevel.Serializable)
                     store.AuthorizeScope(lease, transaction, reference, "Edit")
                     Dim table As String = If(reference.Storage = SilaArchiveStorageKind.General, "dbo.TblGeneralArchiveFile", "dbo.TblScanner")
-                    Using current = SilaArchiveSql.ArchiveCommand(lease, transaction,
+                    Using current = VelratoArchiveSql.ArchiveCommand(lease, transaction,
                         "SELECT COUNT(*) FROM " & table & " WITH(UPDLOCK,HOLDLOCK) WHERE IDNumber=@file AND ISNULL(Del,0)=0", "@file", reference.FileID)
                         If Convert.ToInt32(current.ExecuteScalar()) <> 1 Then Throw New IOException("الملف لم يعد متاحًا.")
                     End Using
 
-                    Using currentJob = SilaArchiveSql.ArchiveCommand(lease, transaction,
+                    Using currentJob = VelratoArchiveSql.ArchiveCommand(lease, transaction,
                         "SELECT COUNT(*) FROM dbo.TblArchiveIndexJob WITH(UPDLOCK,HOLDLOCK) WHERE JobID=@job AND OwnerToken=@owner AND State=N'Running' AND LeaseUntil>SYSUTCDATETIME()", "@job", jobID, "@owner", owner)
                         ' The lease was lost or expired. Returning without Commit discards the
                         ' transaction, so no parts are stored.
@@ -196,10 +196,10 @@ Public NotInheritable Class SilaArchiveIndexRuntime
                     For Each part In response.Parts
                         ' Delete-then-insert lets a repeated part overwrite its earlier rows
                         ' instead of duplicating them.
-                        Using save = SilaArchiveSql.ArchiveCommand(lease, transaction,
+                        Using save = VelratoArchiveSql.ArchiveCommand(lease, transaction,
                             "DELETE dbo.TblArchiveSearchPart WHERE JobID=@job AND Position=@position; INSERT dbo.TblArchiveSearchPart(JobID,Position,Location,OriginalText,SearchText,IsOcr,Confidence) VALUES(@job,@position,@location,@text,@normalized,@ocr,@confidence)",
                             "@job", jobID, "@position", part.Position, "@location", part.Location, "@text", part.Text,
-                            "@normalized", SilaArchiveSearchText.Normalize(part.Text), "@ocr", part.IsOcr, "@confidence", part.Confidence)
+                            "@normalized", VelratoArchiveSearchText.Normalize(part.Text), "@ocr", part.IsOcr, "@confidence", part.Confidence)
                             save.ExecuteNonQuery()
                         End Using
                     Next
@@ -207,8 +207,8 @@ Public NotInheritable Class SilaArchiveIndexRuntime
                     ' Unsupported takes precedence. A finished job becomes Partial if this part
                     ' was partial or an earlier error is recorded. Otherwise the job is queued
                     ' again for the next part.
-                    Dim state As String = If(response.Unsupported, "Unsupported", If(response.Done, If(response.Partial OrElse SilaArchiveSql.ArchiveString(job, "Error").Length > 0, "Partial", "Ready"), "Queued"))
-                    Using done = SilaArchiveSql.ArchiveCommand(lease, transaction,
+                    Dim state As String = If(response.Unsupported, "Unsupported", If(response.Done, If(response.Partial OrElse VelratoArchiveSql.ArchiveString(job, "Error").Length > 0, "Partial", "Ready"), "Queued"))
+                    Using done = VelratoArchiveSql.ArchiveCommand(lease, transaction,
                         "UPDATE dbo.TblArchiveIndexJob SET State=@state,NextPart=@next,OwnerToken=NULL,LeaseUntil=NULL,EngineVersion=@engine,Error=CASE WHEN @partial=1 THEN N'بلغ بعض المحتوى حد الجزء؛ نتيجة جزئية.' ELSE Error END,UpdatedAt=SYSUTCDATETIME() WHERE JobID=@job AND OwnerToken=@owner",
                         "@state", state, "@next", nextPart + 1, "@engine", response.EngineVersion, "@partial", response.Partial, "@job", jobID, "@owner", owner)
                         done.ExecuteNonQuery()

@@ -21,7 +21,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
                 ' The old side is sent as a lowercase SHA-256 hex hash, but the new side goes out
                 ' in full as base64. This must stay in the same form as ImageHashText, or every
                 ' image would look changed. An empty or missing image hashes to "".
-                Dim oldH = If(oldB Is Nothing OrElse oldB.Length = 0, "", SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(oldB)).ToLowerInvariant())
+                Dim oldH = If(oldB Is Nothing OrElse oldB.Length = 0, "", VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(oldB)).ToLowerInvariant())
                 If Not String.Equals(oldH, ImageHashText(newB), StringComparison.Ordinal) Then
                     Dim newText = If(newB Is Nothing OrElse newB.Length = 0, "", Convert.ToBase64String(newB))
                     model.Changes.Add(New VelratoBranchFieldChange("image", oldH, newText))
@@ -157,7 +157,7 @@ Partial Public NotInheritable Class SilaBranchOutbox
 
         Private Shared Function ImageHashText(ByVal bytes As Byte()) As String
             If bytes Is Nothing OrElse bytes.Length = 0 Then Return ""
-            Return SilaOfflineCrypto.ToHex(SilaOfflineCrypto.Sha256Bytes(bytes)).ToLowerInvariant()
+            Return VelratoOfflineCrypto.ToHex(VelratoOfflineCrypto.Sha256Bytes(bytes)).ToLowerInvariant()
         End Function
 
         ''' <summary>Normalizes a live field value into the text form the

@@ -21,12 +21,12 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         If batch AndAlso request.ExpectedDocumentWait = 0 AndAlso request.DocumentWait = 1 Then AssertNoConsumedJournalSource(connection, transaction, request.FatoraID, request.SheetID, CLng(Number(header, "QaidID")))
         ' Expense lines and allocation inputs are saved only when the document was a draft at
         ' load.
-        If request.Expenses IsNot Nothing AndAlso request.ExpectedDocumentWait = 1 Then SilaInvoiceExpenseService.SaveLines(connection, transaction, request.FatoraID, request.SheetID, request.Expenses, request.ExpectedExpenses)
+        If request.Expenses IsNot Nothing AndAlso request.ExpectedDocumentWait = 1 Then VelratoInvoiceExpenseService.SaveLines(connection, transaction, request.FatoraID, request.SheetID, request.Expenses, request.ExpectedExpenses)
         If request.ExpectedDocumentWait = 1 Then
             If request.AllocationInputs IsNot Nothing Then
-                SilaInvoiceExpenseService.SaveAllocationInputs(connection, transaction, request.FatoraID, request.SheetID, request.AllocationInputs)
+                VelratoInvoiceExpenseService.SaveAllocationInputs(connection, transaction, request.FatoraID, request.SheetID, request.AllocationInputs)
             ElseIf request.AllocationPercentages IsNot Nothing Then
-                SilaInvoiceExpenseService.SaveAllocationPercentages(connection, transaction, request.FatoraID, request.SheetID, request.AllocationPercentages)
+                VelratoInvoiceExpenseService.SaveAllocationPercentages(connection, transaction, request.FatoraID, request.SheetID, request.AllocationPercentages)
             End If
         End If
 
@@ -79,7 +79,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         Dim centerID = CLng(Number(header, "TreeCostID"))
         request.WorkOrderID = CLng(Number(header, "GarmetraAmalID"))
         request.WorkOrderMovementType = CInt(Number(header, "GarmetraAmalHarakaType"))
-        Dim expenses = SilaInvoiceExpenseService.GetManufacturingExpenseTotals(connection, transaction, request.FatoraID, request.SheetID, If(request.FormType = 14, request.WorkOrderLoading, 0D))
+        Dim expenses = VelratoInvoiceExpenseService.GetManufacturingExpenseTotals(connection, transaction, request.FatoraID, request.SheetID, If(request.FormType = 14, request.WorkOrderLoading, 0D))
         ' Manufacturing values materials at the net after discount; purchases and returns use the
         ' gross total.
         Dim itemSalesBase = Number(header, If(request.FormType = 14, "FatoraAlsafy", "FatoraTotal"))
@@ -111,7 +111,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                 result.OutputUnitPrice = Math.Round((result.ManufacturingOutputs(0).InventoryCostTotal / rate) / result.ManufacturingOutputs(0).Quantity, 6, MidpointRounding.AwayFromZero)
             End If
         Else
-            SilaInvoiceExpenseService.ApplyInvoiceCosts(connection, transaction, request.FatoraID, request.SheetID, expenses.Total, request.AllocationMode, request.CostAsLastPurchase, request.DocumentWait = 0)
+            VelratoInvoiceExpenseService.ApplyInvoiceCosts(connection, transaction, request.FatoraID, request.SheetID, expenses.Total, request.AllocationMode, request.CostAsLastPurchase, request.DocumentWait = 0)
             If request.DocumentWait = 0 AndAlso Not request.SuppressJournal AndAlso request.PurchaseDebitAccountOverride <= 0 Then
                 ' Stock value net of allocated expenses must equal the purchase total. This is
                 ' checked only when posting to the stock account with a journal.
@@ -122,8 +122,8 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
 
         If batch Then
             If request.DocumentWait = 0 OrElse request.ExpectedDocumentWait = 0 Then
-                If request.DocumentWait = 0 Then SilaManufacturingDemandService.ValidateReservedSources(connection, transaction, request.FatoraID, request.SheetID, False)
-                SilaInventoryValuationReplayService.Apply(connection, transaction, request.FatoraID, request.SheetID, request.DocumentWait = 0, request.CostAsLastPurchase, SilaWorkspaceAuthorizationService.CurrentUserNumber(), SilaInventoryValuationReplayService.TokenAllowsLockedRewrite(request.RevaluationPreviewToken))
+                If request.DocumentWait = 0 Then VelratoManufacturingDemandService.ValidateReservedSources(connection, transaction, request.FatoraID, request.SheetID, False)
+                SilaInventoryValuationReplayService.Apply(connection, transaction, request.FatoraID, request.SheetID, request.DocumentWait = 0, request.CostAsLastPurchase, VelratoWorkspaceAuthorizationService.CurrentUserNumber(), SilaInventoryValuationReplayService.TokenAllowsLockedRewrite(request.RevaluationPreviewToken))
                 If request.DocumentWait = 0 Then
                     Dim batchDocument = SilaManufacturingBatchService.Load(connection, transaction, request.FatoraID, request.SheetID, True)
                     result.ManufacturingOutputs = batchDocument.Outputs
@@ -195,11 +195,11 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                 AddJournal(connection, transaction, result.QaidID, request, supplierAccount, centerID, currencyID, rate, Number(header, "CurrFatoraAlsafy"), request.FormType = 4, note, Number(header, "FatoraAlsafy"), True, Nothing, 0L, 0L)
             End If
             If batch Then
-                SilaInvoiceExpenseService.AppendManufacturingBatchExpenseJournal(connection, transaction, request.FatoraID, request.SheetID, result.QaidID, result.ManufacturingOutputs, request.BaseCurrencyID, request.WorkOrderLoading)
+                VelratoInvoiceExpenseService.AppendManufacturingBatchExpenseJournal(connection, transaction, request.FatoraID, request.SheetID, result.QaidID, result.ManufacturingOutputs, request.BaseCurrencyID, request.WorkOrderLoading)
             Else
                 ' Expenses go to the output store for manufacturing and to the header store
                 ' otherwise.
-                SilaInvoiceExpenseService.AppendExpenseJournal(connection, transaction, request.FatoraID, request.SheetID, result.QaidID, request.FormType, If(request.FormType = 14, request.OutputStoreID, CLng(Number(header, "StoreID"))), centerID, request.BaseCurrencyID, If(request.FormType = 14, request.WorkOrderLoading, 0D))
+                VelratoInvoiceExpenseService.AppendExpenseJournal(connection, transaction, request.FatoraID, request.SheetID, result.QaidID, request.FormType, If(request.FormType = 14, request.OutputStoreID, CLng(Number(header, "StoreID"))), centerID, request.BaseCurrencyID, If(request.FormType = 14, request.WorkOrderLoading, 0D))
             End If
             ' Validated after expense lines are appended, so they count in the check.
             ValidateJournal(connection, transaction, result.QaidID)

@@ -109,7 +109,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
         ' minus FatoraAlkhasm equals FatoraAlsafy exactly.
         Execute(con, tx, "UPDATE dbo.TblFatora SET CurrFatoraTotal=@gross,FatoraTotal=@basegross,CurrFatoraAlsafy=@net,FatoraAlsafy=@basenet,CurrFatoraAlkhasm=@discount,FatoraAlkhasm=@basediscount WHERE FatoraID=@invoice AND DocumentType=@sheet", "@gross", grossCurrency, "@basegross", Money(grossCurrency * rate), "@net", netCurrency, "@basenet", Money(netCurrency * rate), "@discount", discount, "@basediscount", Money(grossCurrency * rate) - Money(netCurrency * rate), "@invoice", invoice, "@sheet", sheet)
         Dim workOrderLoading = Number(output.Rows(0), "AltahmelQema")
-        Dim expenses = SilaInvoiceExpenseService.GetManufacturingExpenseTotals(con, tx, invoice, sheet, workOrderLoading)
+        Dim expenses = VelratoInvoiceExpenseService.GetManufacturingExpenseTotals(con, tx, invoice, sheet, workOrderLoading)
         ' For example, net 450 at rate 2 is 900 base; with 100 base expenses that is 1000 base,
         ' 500 in currency, and unit price 200 at quantity 2.5.
         Dim result As New VelratoInvoicePostingResult With {.OutputBaseTotal = Money(netCurrency * rate + expenses.Total), .ExpenseBaseTotal = expenses.Total}

@@ -250,7 +250,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
             line("AllocationBaseCost") = 0D
             line("AllocationBaseTotal") = 0D
         Next
-        allocated = SilaInvoiceExpenseService.PreviewAllocation(lines, Money(netBaseTotal), SilaInvoiceExpenseAllocationMode.ByValue, True)
+        allocated = VelratoInvoiceExpenseService.PreviewAllocation(lines, Money(netBaseTotal), SilaInvoiceExpenseAllocationMode.ByValue, True)
         For Each row As DataRow In allocated.Rows
             Dim inventoryTotal = Number(row, "ExpenseAllocated3")
             Dim allocatedQuantity = Number(row, "Kmia")

@@ -151,7 +151,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
             ' rate, times Kmia / UnitKmia.
             row("AllocationWeight") = If(row.IsNull("CurrSar"), Number(row, "Sar") * Number(row, "Kmia") / unitFactor, Number(row, "CurrSar") * lineRate * Number(row, "Kmia") / unitFactor)
         Next
-        Dim allocated = SilaInvoiceExpenseService.PreviewAllocation(rows, total, SilaInvoiceExpenseAllocationMode.ByValue, True)
+        Dim allocated = VelratoInvoiceExpenseService.PreviewAllocation(rows, total, SilaInvoiceExpenseAllocationMode.ByValue, True)
         Dim storeAmounts As New SortedDictionary(Of Long, Decimal)
         For Each row As DataRow In allocated.Rows
             Dim store = CLng(Number(row, "StoreID"))

@@ -285,7 +285,7 @@ Partial Public NotInheritable Class SilaInvoiceDocumentPostingService
                     .ManufacturingOutputs = batch.Outputs,
                     .ManufacturingDiscountPercent = batch.DiscountPercent,
                     .WorkOrderLoading = batch.WorkOrderLoading,
-                    .Expenses = SilaInvoiceExpenseService.LoadLines(probe, probeTx, invoice, sheet),
+                    .Expenses = VelratoInvoiceExpenseService.LoadLines(probe, probeTx, invoice, sheet),
                     .ReviewRecipientUserNo = reviewRecipient
                 }
                 probeTx.Commit()

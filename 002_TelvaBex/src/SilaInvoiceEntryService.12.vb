@@ -84,7 +84,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
     Private Shared Sub SaveWebExpenses(c As SqlConnection, tx As SqlTransaction, result As VelratoInvoiceEntrySaveResult,
                                        expenses As WebInvoiceExpenses)
         If expenses Is Nothing Then Exit Sub
-        Dim existing = SilaInvoiceExpenseService.LoadLines(c, tx, result.FatoraID, result.DocumentType)
+        Dim existing = VelratoInvoiceExpenseService.LoadLines(c, tx, result.FatoraID, result.DocumentType)
         For Each expense In expenses.Lines
             expense.FatoraID = result.FatoraID : expense.DocumentType = result.DocumentType
             ' A line with ExpenseID 0 or less is treated as new, and an unknown positive ID
@@ -101,7 +101,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         ' percent is given. This throw sits before the Try, so it reaches the caller unmapped.
         If expenses.LinePercents.Any(Function(p) p.HasValue) AndAlso expenses.LinePercents.Count <> result.LineIds.Count Then Throw New InvalidOperationException("WEB_LINE_IDENTITY_ALIGNMENT")
         Try
-            SilaInvoiceExpenseService.SaveLines(c, tx, result.FatoraID, result.DocumentType, expenses.Lines, expenses.Mode,
+            VelratoInvoiceExpenseService.SaveLines(c, tx, result.FatoraID, result.DocumentType, expenses.Lines, expenses.Mode,
                                                     existing)
             ' Allocation inputs are written only in ByPercentage mode, and lines without a percent
             ' are left out of the map.
@@ -112,7 +112,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
                     If expenses.LinePercents(i).HasValue Then percents(result.LineIds(i)) = New VelratoInvoiceExpenseAllocationInput() With {
                         .Percent = expenses.LinePercents(i).Value}
                 Next
-                SilaInvoiceExpenseService.SaveAllocationInputs(c, tx, result.FatoraID, result.DocumentType, percents)
+                VelratoInvoiceExpenseService.SaveAllocationInputs(c, tx, result.FatoraID, result.DocumentType, percents)
             End If
         Catch ex As DBConcurrencyException
             Throw New SilaWebRejection("WEB_DOCUMENT_CHANGED", "expenses")
@@ -269,7 +269,7 @@ Partial Public NotInheritable Class SilaInvoiceEntryService
         ' A null or empty list inserts nothing. Each serial becomes one row, with the purchase or
         ' sale quantity flag set to 1 by document kind.
         If line.Serials Is Nothing OrElse line.Serials.Count = 0 Then Exit Sub
-        Dim shra = If(SilaSerialNumberEntry.IsShraDocument(draft.MainFormType), 1D, 0D), pay = If(SilaSerialNumberEntry.IsPayDocument(draft.MainFormType), 1D, 0D)
+        Dim shra = If(VelratoSerialNumberEntry.IsShraDocument(draft.MainFormType), 1D, 0D), pay = If(VelratoSerialNumberEntry.IsPayDocument(draft.MainFormType), 1D, 0D)
         For Each serial In line.Serials
             InsertRow(c, tx, "TblSerialNumber", New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
                 {"ItemIDNumber", idNumber}, {"SerialItemID", line.ItemId}, {"DocumentType", result.DocumentType},

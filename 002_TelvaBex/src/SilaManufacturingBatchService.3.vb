@@ -115,7 +115,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
             expenseRow("ManualExpenseAllocation") = If(output.ManualOverheadAmount.HasValue, CType(output.ManualOverheadAmount.Value, Object), DBNull.Value)
             expenseView.Rows.Add(expenseRow)
         Next
-        Dim expensePreview = SilaInvoiceExpenseService.PreviewAllocation(expenseView, result.ExpenseTotal, mode, requireComplete)
+        Dim expensePreview = VelratoInvoiceExpenseService.PreviewAllocation(expenseView, result.ExpenseTotal, mode, requireComplete)
         For Each row As DataRow In expensePreview.Rows
             Dim output = outputMap(Convert.ToInt64(N(row, "IDNumber", 0D)))
             output.ExpenseAllocated = N(row, "ExpenseAllocated", 0D)

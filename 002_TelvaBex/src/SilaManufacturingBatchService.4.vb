@@ -98,7 +98,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
                     "WHERE l.FatoraID=@invoice AND l.DocumentType=@sheet AND l.Del=1 AND o.Del=0",
                     "@invoice", invoice, "@sheet", sheet)) > 0
             If isCommitted OrElse hasAuthority Then
-                SilaManufacturingDemandService.ValidateReservedSources(con, tx, invoice, sheet, hasAuthority)
+                VelratoManufacturingDemandService.ValidateReservedSources(con, tx, invoice, sheet, hasAuthority)
             End If
         End If
         ' A link's state follows its output: a deleted document or a deleted output marks the link
@@ -201,7 +201,7 @@ Partial Public NotInheritable Class SilaManufacturingBatchService
             row("CostAllocationPercent") = 0D
             table.Rows.Add(row)
         Next
-        Return SilaInvoiceExpenseService.PreviewAllocation(table, Money(total), SilaInvoiceExpenseAllocationMode.ByValue, True).Rows.Cast(Of DataRow)().Select(Function(row) N(row, "ExpenseAllocated", 0D)).ToList()
+        Return VelratoInvoiceExpenseService.PreviewAllocation(table, Money(total), SilaInvoiceExpenseAllocationMode.ByValue, True).Rows.Cast(Of DataRow)().Select(Function(row) N(row, "ExpenseAllocated", 0D)).ToList()
     End Function
 
     Private Shared Function ReadHeader(ByVal con As SqlConnection, ByVal tx As SqlTransaction, ByVal invoice As Long, ByVal sheet As Long, ByVal writable As Boolean, Optional ByVal lockRows As Boolean = True) As DataRow

@@ -401,8 +401,8 @@ Friend NotInheritable Class SilaQaidLinesImportProfile
         Dim draft = BuildDraft(row, treeID)
         ' Normalize runs before Validate and before ma and da are read. CheckGroups and Save sum
         ' those values to test balance.
-        SilaQaidLineValidator.Normalize(draft, _settings.ValidationContext)
-        Dim validation = SilaQaidLineValidator.Validate(draft, _settings.ValidationContext)
+        VelratoQaidLineValidator.Normalize(draft, _settings.ValidationContext)
+        Dim validation = VelratoQaidLineValidator.Validate(draft, _settings.ValidationContext)
         If validation.State <> SilaQaidLineValidationState.Valid Then
             row.AddError(FieldFor(validation.FocusField), ArabicFor(validation.ErrorCode, validation.ErrorMessage))
         End If

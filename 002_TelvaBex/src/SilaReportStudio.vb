@@ -338,7 +338,7 @@ Public NotInheritable Class SilaReportStudio
                 End If
             End If
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ReportStudio.Narrative", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ReportStudio.Narrative", "", Nothing)
         End Try
         Return result
     End Function
@@ -372,7 +372,7 @@ Public NotInheritable Class SilaReportStudio
                 ' خطأ تحقّق صريح — ليس إخفاقًا نظاميًا.
                 Return Failed("UNAVAILABLE", ex.Message)
             Catch ex As Exception
-                SilaFailureDiagnostics.Capture(ex, "ReportStudio.NativeCatalog", "", Nothing)
+                VelratoFailureDiagnostics.Capture(ex, "ReportStudio.NativeCatalog", "", Nothing)
                 Return Failed("REPORT_FAILED", "تعذر قراءة المصدر الأصيل للتقرير.")
             End Try
         End If

@@ -47,7 +47,7 @@ Friend NotInheritable Class SilaReportStudioService
         If Not capabilities.CanGenerateAi Then
             ' A quota refusal is raised as SilaAiQuotaException, so it stays distinct from a
             ' permission refusal.
-            If capabilities.ReasonCode = "quota" Then Throw New SilaAiQuotaException(capabilities.ReasonText, "studio_quota", Nothing)
+            If capabilities.ReasonCode = "quota" Then Throw New VelratoAiQuotaException(capabilities.ReasonText, "studio_quota", Nothing)
             Throw New UnauthorizedAccessException(capabilities.ReasonText)
         End If
         Return capabilities
@@ -81,7 +81,7 @@ Friend NotInheritable Class SilaReportStudioService
     Friend Shared Sub DemandAiLicensed(ByVal context As VelratoReportStudioContext)
         DemandCurrentAuthority(context)
         If Not SilaReportStudioAccess.IsSilaProduct() Then Throw New UnauthorizedAccessException("استوديو التقارير متاح في نظام سيلا.")
-        If Not context.ReportAllowed("BarSilaAi") OrElse Not SilaModuleAccessService.HasSilaAiLicence() Then
+        If Not context.ReportAllowed("BarSilaAi") OrElse Not VelratoModuleAccessService.HasSilaAiLicence() Then
             Throw New UnauthorizedAccessException("محرك التقارير يحتاج صلاحية وترخيص سيلا AI.")
         End If
     End Sub
@@ -172,7 +172,7 @@ Friend NotInheritable Class SilaReportStudioService
         Catch ex As UnauthorizedAccessException
             Throw
         Catch ex As Exception
-            SilaFailureDiagnostics.Capture(ex, "ReportStudio.TemplatesCatalog", "", Nothing)
+            VelratoFailureDiagnostics.Capture(ex, "ReportStudio.TemplatesCatalog", "", Nothing)
             templates = New JArray()
         End Try
         Dim payload = New JObject(
@@ -337,7 +337,7 @@ Friend NotInheritable Class SilaReportStudioService
             ' the cached system block match.
             If _studioSystemBlockA IsNot Nothing Then Return _studioSystemBlockA
             Dim blockA = New StringBuilder()
-            blockA.AppendLine(SilaAiEngine.Knowledge("SILA_AI_PERSONA.md"))
+            blockA.AppendLine(VelratoAiEngine.Knowledge("SILA_AI_PERSONA.md"))
             blockA.AppendLine()
             blockA.AppendLine("## دورك في استوديو التقارير")
             blockA.AppendLine("تصمم تعريف تقرير واحد لكل طلب، وتكمل طلبات المتابعة على التعريف الحالي؛ لا تكلم المستخدم نصًا خارج JSON.")
@@ -365,7 +365,7 @@ Friend NotInheritable Class SilaReportStudioService
             blockF.AppendLine()
             blockF.AppendLine(FreeQueryRules())
             blockF.AppendLine()
-            blockF.AppendLine(SilaAiEngine.Knowledge("SILA_AI_DATABASE.md"))
+            blockF.AppendLine(VelratoAiEngine.Knowledge("SILA_AI_DATABASE.md"))
             _studioSystemBlockFreeQuery = blockF.ToString().Trim()
             Return _studioSystemBlockFreeQuery
         End SyncLock
@@ -526,7 +526,7 @@ Friend NotInheritable Class SilaReportStudioService
                 ' الحصة تُفحص قبل أي طلب خارجي.
                 Dim gate = SilaAiQuotaService.EvaluateExecution("", logContext, prompt)
                 If gate Is Nothing OrElse Not gate.CanExecute OrElse gate.IsBlocked OrElse gate.IsAiDisabled Then
-                    Throw New SilaAiQuotaException(If(gate Is Nothing, "تعذر التحقق من الحصة.", gate.MessageText), "studio_quota", Nothing)
+                    Throw New VelratoAiQuotaException(If(gate Is Nothing, "تعذر التحقق من الحصة.", gate.MessageText), "studio_quota", Nothing)
                 End If
                 clientId = gate.ClientID
                 liteOnly = gate.IsLiteOnly
@@ -559,7 +559,7 @@ Friend NotInheritable Class SilaReportStudioService
                 ' accepted go round again.
                 If Not response.Succeeded Then
                     Dim failureCode = If(response.ErrorCode, "")
-                    Throw New InvalidOperationException(If(failureCode.StartsWith("budget_", StringComparison.Ordinal), SilaAiEngine.BudgetText(failureCode, response.ResetUtc), SilaAiEngine.FailureText(response)))
+                    Throw New InvalidOperationException(If(failureCode.StartsWith("budget_", StringComparison.Ordinal), VelratoAiEngine.BudgetText(failureCode, response.ResetUtc), VelratoAiEngine.FailureText(response)))
                 End If
                 ' An oversized reply fails outright rather than being retried.
                 If response.Text.Length > 64000 Then Throw New InvalidOperationException("تعريف النموذج أكبر من المسموح.")
@@ -633,7 +633,7 @@ Friend NotInheritable Class SilaReportStudioService
                     New JProperty("content", "تعذر اعتماد الرد: " & rejectionReason & ". أعد JSON واحدًا صحيحًا بالشكل المطلوب فقط، وصحّح هذا الخطأ دون تغيير بقية التعريف.")))
                 attempt += 1
             Loop
-            If lastFault IsNot Nothing Then SilaFailureDiagnostics.Capture(lastFault, "ReportStudio.Generate", "", Nothing)
+            If lastFault IsNot Nothing Then VelratoFailureDiagnostics.Capture(lastFault, "ReportStudio.Generate", "", Nothing)
             Throw New InvalidOperationException("لم أتمكن من تجهيز هذا التقرير. اكتب الطلب بصيغة أبسط أو اختر تقريرًا من «أفكار للتقارير».")
         End Using
     End Function

@@ -32,8 +32,8 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
             CancelCompanyWarmup()
             cancellation = New CancellationTokenSource()
             _companyWarmupCancellation = cancellation
-            SilaReadOnlyDataLoader.ClearSessionCache()
-            SilaWorkspaceReferenceCache.Invalidate()
+            VelratoReadOnlyDataLoader.ClearSessionCache()
+            VelratoWorkspaceReferenceCache.Invalidate()
         End SyncLock
         ' Requests resume only after the previous company's caches were cleared above.
         RequestGate.Resume()
@@ -68,10 +68,10 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
                 Async Function()
                     Try
                         cancellation.Token.ThrowIfCancellationRequested()
-                        Await SilaWorkspaceReferenceCache.WarmAsync(cancellation.Token).ConfigureAwait(False)
+                        Await VelratoWorkspaceReferenceCache.WarmAsync(cancellation.Token).ConfigureAwait(False)
 
                         cancellation.Token.ThrowIfCancellationRequested()
-                        Await SilaInvoiceStartupCache.WarmUpCompanyInvoiceDataAsync(cancellation.Token).ConfigureAwait(False)
+                        Await VelratoInvoiceStartupCache.WarmUpCompanyInvoiceDataAsync(cancellation.Token).ConfigureAwait(False)
                     Catch ex As OperationCanceledException
                     Catch ex As Exception
                         Trace.WriteLine("Company scope warmup failed: " & ex.ToString())
@@ -118,7 +118,7 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
     End Sub
 
     Public Shared Sub StopUserScope(ByVal mainForm As FrmMain)
-        SilaDocumentClassificationRuntime.StopCurrent()
+        VelratoDocumentClassificationRuntime.StopCurrent()
         SilaPermissionEvaluator.Invalidate()
         SilaPermissionEvaluator.ForgetLastKnownGood()
         TelvaBexModule.OBJ.ResetAmbientConnection()
@@ -133,7 +133,7 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
     End Sub
 
     Public Shared Sub ResetCompanyScope()
-        SilaDocumentClassificationRuntime.StopCurrent()
+        VelratoDocumentClassificationRuntime.StopCurrent()
         SilaPermissionEvaluator.Invalidate()
         SilaPermissionEvaluator.ForgetLastKnownGood()
         SilaPermissionV2SchemaService.ResetConnectionCache()
@@ -145,8 +145,8 @@ Public NotInheritable Class SilaRuntimeServiceCoordinator
             _companyScopeKey = String.Empty
             _userScopeKey = String.Empty
             VelratoSessionContext.Clear()
-            SilaWorkspaceReferenceCache.Invalidate()
-            SilaReadOnlyDataLoader.ClearSessionCache()
+            VelratoWorkspaceReferenceCache.Invalidate()
+            VelratoReadOnlyDataLoader.ClearSessionCache()
         End SyncLock
         SilaBranchMode.Clear()
     End Sub

@@ -424,7 +424,7 @@ Public NotInheritable Class SilaSlabBarcodeService
                         ' Runs in the same transaction, so the default barcode and the
                         ' sub-pack cleanup commit or roll back together with the delete.
                         RefreshDefaultItemBarcode(connection, transaction, itemId)
-                        SilaSlabSubPacks.DissolveSingletons(connection, transaction, itemId)
+                        VelratoSlabSubPacks.DissolveSingletons(connection, transaction, itemId)
                         transaction.Commit()
                     End If
                 End Using
@@ -509,7 +509,7 @@ Public NotInheritable Class SilaSlabBarcodeService
 
             ' When the sub-pack model is not ready, an empty SubPackCode column keeps the
             ' schema the same either way.
-            Dim selectPrefix As String = If(SilaSlabSubPacks.IsReady(connection, Nothing), "ISNULL(b.SubPackCode,N'') AS SubPackCode, ", "CONVERT(nvarchar(400),N'') AS SubPackCode, ")
+            Dim selectPrefix As String = If(VelratoSlabSubPacks.IsReady(connection, Nothing), "ISNULL(b.SubPackCode,N'') AS SubPackCode, ", "CONVERT(nvarchar(400),N'') AS SubPackCode, ")
             Dim selectSql As String = "SELECT b.BarcodeID, b.ItemID, b.BarcodeUnitID, b.ItemBarcode, b.Alhozma, b.Altol, b.Alard, b.Alertefa, ISNULL(b.BarcodeSale,0) AS BarcodeSale, " &
                 "CASE WHEN ISNULL(b.BarcodeSale,0)=1 THEN N'مباع' ELSE N'غير مباع' END AS BarcodeSaleStatus, " & selectPrefix & "u.UnitName AS BarcodeUnitName " &
                 "FROM dbo.TblBarcode b LEFT JOIN dbo.TblUnity u ON u.UnitID=b.BarcodeUnitID " &
@@ -542,7 +542,7 @@ Public NotInheritable Class SilaSlabBarcodeService
     Public Shared Function LoadItemStatement(itemId As Long) As VelratoSlabItemStatement
         Dim itemCode As String = String.Empty
         Dim itemName As String = String.Empty
-        Dim rows As New List(Of SilaSlabStatementRow)()
+        Dim rows As New List(Of VelratoSlabStatementRow)()
         Dim connectionString As String = CurrentConnectionString()
         ' Build is still called, with an empty code, an empty name and no rows.
         If itemId <= 0 OrElse connectionString.Length = 0 Then Return SilaSlabAreaLogic.Build(itemId, itemCode, itemName, rows)
@@ -571,7 +571,7 @@ Public NotInheritable Class SilaSlabBarcodeService
                     adapter.Fill(linesTable)
                 End Using
                 For Each row As DataRow In linesTable.Rows
-                    rows.Add(New SilaSlabStatementRow With {
+                    rows.Add(New VelratoSlabStatementRow With {
                         .BarcodeID = CLng(row("BarcodeID")),
                         .ItemBarcode = Convert.ToString(row("ItemBarcode")),
                         .Pack = Convert.ToString(row("Alhozma")),

@@ -117,7 +117,7 @@ Partial Public NotInheritable Class SilaWebRequests
                 Convert.ToInt64(NumberOf(pairRow, "I"))))
         Next
         Dim lineDims As List(Of DocDims) = JournalLineDims(c, tx, user, body, dims, draft, existingPairs)
-        Dim response As SilaJournalEntrySaveResult = SilaJournalEntryService.ReplaceWebJournal(
+        Dim response As SilaJournalEntrySaveResult = VelratoJournalEntryService.ReplaceWebJournal(
             c, tx, CInt(doc.QaidID), doc.DocumentID, draft, CInt(user.UserNo))
         ' Dimension tagging is forced when the header had a branch or any old line carried a
         ' project pair other than (0,0).

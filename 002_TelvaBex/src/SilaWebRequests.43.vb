@@ -195,7 +195,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' A failure while capturing diagnostics is swallowed, so the apply-failed code is still
         ' returned.
         Try
-            SilaFailureDiagnostics.Capture(ex, stage)
+            VelratoFailureDiagnostics.Capture(ex, stage)
         Catch captureFailure As Exception
         End Try
         Return BranchDocApplyFailedCode

@@ -38,7 +38,7 @@ Partial Public NotInheritable Class SilaWebRequests
         ' From here on IdNumber holds the saved OutputLineID, which the raw rows, contributions,
         ' demand links and serials refer to.
         For i As Integer = 0 To outputs.Count - 1 : outputs(i).IdNumber = savedOutputs(i).OutputLineID : Next
-        If expenses.Count > 0 Then SilaInvoiceExpenseService.SaveLines(c, tx, fatoraId, sheetId, expenses, Nothing, Nothing)
+        If expenses.Count > 0 Then VelratoInvoiceExpenseService.SaveLines(c, tx, fatoraId, sheetId, expenses, Nothing, Nothing)
 
         For Each raw As ManufacturingLine In raws
             ' Entered quantity in base units, rounded to 3 places. For example, 2.5 units at

@@ -113,7 +113,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
             SilaWhatsAppWorkerLifecycle.DefaultMaxIdleDelay)
         _administration = SilaWhatsAppSessionAdministrationFactory.Create(
             authenticatedUserNumber, databaseIdentity, deviceFingerprint, authorization, provider, keyStore,
-            _centerRepository, repository, SilaWhatsAppApplicationWorkerHost.CreateQuiescenceController(ownerKey),
+            _centerRepository, repository, VelratoWhatsAppApplicationWorkerHost.CreateQuiescenceController(ownerKey),
             resourceAuthorization)
     End Sub
 
@@ -296,7 +296,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
                 Throw New ArgumentException("Every campaign recipient is required.", NameOf(recipients))
             End If
 
-            Dim normalizedRecipient = SilaWhatsAppE164.Normalize(recipient.RecipientE164)
+            Dim normalizedRecipient = VelratoWhatsAppE164.Normalize(recipient.RecipientE164)
             requests.Add(New SilaWhatsAppEnqueueRequest() With {
                 .RequestId = Guid.Empty,
                 .BatchId = options.BatchId,
@@ -704,7 +704,7 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
         Try
             Return _administration.UnlinkPendingDeletionLocally(_authenticatedUserNumber)
         Catch ex As Exception
-            SilaWhatsAppRuntimeComposition.RecordFailure(
+            VelratoWhatsAppRuntimeComposition.RecordFailure(
                 ex,
                 "WA_PENDING_DELETION_UNLINK_FAILED")
             Return False
@@ -979,12 +979,12 @@ Public NotInheritable Class SilaWhatsAppCenterRuntime
                          ' An incomplete result is recorded under its own diagnostic code,
                          ' wrapped so it carries that code as the message.
                          If Not result.Completed Then
-                             SilaWhatsAppRuntimeComposition.RecordFailure(
+                             VelratoWhatsAppRuntimeComposition.RecordFailure(
                                  New InvalidOperationException(result.DiagnosticCode),
                                  result.DiagnosticCode)
                          End If
                      Catch ex As Exception
-                         SilaWhatsAppRuntimeComposition.RecordFailure(
+                         VelratoWhatsAppRuntimeComposition.RecordFailure(
                              ex, "WA_PENDING_DELETION_REPAIR_FAILED")
                      End Try
                  End Function)

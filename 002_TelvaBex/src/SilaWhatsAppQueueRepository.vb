@@ -127,7 +127,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
             Throw New InvalidOperationException("SILA_WHATSAPP_ENQUEUE_UNAUTHORIZED")
         End If
         ' The recipient is stored in canonical form, and replays compare against that form.
-        Dim normalizedRecipient As String = SilaWhatsAppE164.Normalize(queueRequest.RecipientE164)
+        Dim normalizedRecipient As String = VelratoWhatsAppE164.Normalize(queueRequest.RecipientE164)
         Using connection As New SqlConnection(_connectionString)
             connection.Open()
             Using transaction = connection.BeginTransaction(IsolationLevel.Serializable)
@@ -283,7 +283,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
                 mobile = If(reader.IsDBNull(1), String.Empty, reader.GetString(1))
             End Using
         End Using
-        If Not SilaWhatsAppE164.IsMissingAccountPhone(country, mobile) Then Return
+        If Not VelratoWhatsAppE164.IsMissingAccountPhone(country, mobile) Then Return
         ' The in-transaction guard is used when a user id and that guard are both present.
         ' Otherwise the plain guard decides. With no user id or no guard, the save is denied.
         If Not If(request.UserId.HasValue AndAlso AccountPhoneSaveWithinAllowed IsNot Nothing,
@@ -295,7 +295,7 @@ Public NotInheritable Class SilaWhatsAppQueueRepository
             job.AccountPhoneSaveDenied = True
             Return
         End If
-        SilaWhatsAppE164.ToAccountFields(recipient, country, mobile)
+        VelratoWhatsAppE164.ToAccountFields(recipient, country, mobile)
         ' Edit stamps use the local clock split into date and time columns, unlike the UTC stamps
         ' on queue rows.
         Dim saveDate As Date = Date.Now

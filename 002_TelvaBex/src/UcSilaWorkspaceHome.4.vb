@@ -149,7 +149,7 @@ Partial Public Class UcSilaWorkspaceHome
         ApplyTileGeometry(tileViewApps, itemSize, gap, padding)
         ApplyTileGeometry(tileViewAdministration, itemSize, gap, padding)
         shortcutRibbonSurface.ApplyLayoutProfile(itemSize, gap, padding, density = WorkspaceHomeVisualDensity.Compact)
-        ApplyTileHtmlTheme(If(SilaWorkspaceThemeHelper.IsDarkTheme, SilaWorkspaceThemeHelper.WindowColor, Color.White), SilaWorkspaceThemeHelper.GetTextColor(Appearance.BackColor), SilaWorkspaceThemeHelper.BorderColor)
+        ApplyTileHtmlTheme(If(VelratoWorkspaceThemeHelper.IsDarkTheme, VelratoWorkspaceThemeHelper.WindowColor, Color.White), VelratoWorkspaceThemeHelper.GetTextColor(Appearance.BackColor), VelratoWorkspaceThemeHelper.BorderColor)
     End Sub
 
     Private Function WorkspaceScale() As Single
@@ -189,7 +189,7 @@ Partial Public Class UcSilaWorkspaceHome
         If svg Is Nothing AndAlso raster IsNot Nothing Then Return raster
         If svg Is Nothing Then svg = svgLauncherIcons(fallbackKey)
         If svg Is Nothing Then Return Nothing
-        Dim paletteKey = SilaWorkspaceThemeHelper.IconPaletteKey
+        Dim paletteKey = VelratoWorkspaceThemeHelper.IconPaletteKey
         ' Rendered icons depend on the theme palette, so the cache is emptied whenever the palette
         ' key changes.
         If _sourceImagePalette <> paletteKey Then
@@ -199,7 +199,7 @@ Partial Public Class UcSilaWorkspaceHome
         Dim image As Image = Nothing
         ' The cache is keyed by the SvgImage instance and renders each one once at 64x64.
         If _sourceImages.TryGetValue(svg, image) Then Return image
-        image = SilaWorkspaceThemeHelper.RenderSvgIcon(svg, New Size(64, 64))
+        image = VelratoWorkspaceThemeHelper.RenderSvgIcon(svg, New Size(64, 64))
         _sourceImages.Add(svg, image)
         Return image
     End Function

@@ -16,7 +16,7 @@ Partial Public Class UcSilaWorkspaceHome
            IsDisposed OrElse Disposing OrElse
            Visible = False OrElse
            LicenseManager.UsageMode = LicenseUsageMode.Designtime OrElse
-           SilaWorkspaceAuthorizationService.CurrentUserNumber() < 0 Then
+           VelratoWorkspaceAuthorizationService.CurrentUserNumber() < 0 Then
             Return
         End If
 
@@ -213,7 +213,7 @@ Partial Public Class UcSilaWorkspaceHome
     Private Function MyDayRowImage(svg As SvgImage) As Image
 
         If svg Is Nothing Then Return Nothing
-        Dim palette = SilaWorkspaceThemeHelper.IconPaletteKey
+        Dim palette = VelratoWorkspaceThemeHelper.IconPaletteKey
         ' The cache is keyed by SvgImage instance. A theme palette change drops all bitmaps so
         ' icons are redrawn in the new colors.
         If _myDayIconPalette <> palette Then
@@ -222,7 +222,7 @@ Partial Public Class UcSilaWorkspaceHome
         End If
         Dim cached As Image = Nothing
         If _myDayIconImages.TryGetValue(svg, cached) Then Return cached
-        Dim image = SilaWorkspaceThemeHelper.RenderSvgIcon(svg, New Size(24, 24))
+        Dim image = VelratoWorkspaceThemeHelper.RenderSvgIcon(svg, New Size(24, 24))
         _myDayIconImages.Add(svg, image)
         Return image
 

@@ -545,7 +545,7 @@ Public Class UcWorkspaceInventoryDashboard
         If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
 
         ' زر تحديث هو الدخول الصادق الوحيد لتخطي الكاش.
-        VelratoWorkspaceAnalyticsSnapshotCache.InvalidateAll()
+        SilaWorkspaceAnalyticsSnapshotCache.InvalidateAll()
         ' Unlike a date or store change, the drilldown is left as it is.
         RaiseEvent ReloadRequested(False)
     End Sub
@@ -554,7 +554,7 @@ Public Class UcWorkspaceInventoryDashboard
         If _accessState = SilaWorkspaceDashboardAccessState.Denied Then Return
 
         ' زر إعادة المحاولة مسار إرادي لا يجب أن يعيد رسائل الفشل السابقة من الكاش.
-        VelratoWorkspaceAnalyticsSnapshotCache.InvalidateAll()
+        SilaWorkspaceAnalyticsSnapshotCache.InvalidateAll()
         RaiseEvent ReloadRequested(False)
     End Sub
 

@@ -279,12 +279,12 @@ Partial Public Class UcWorkspaceTransactionDashboard
 
     Private Sub workspaceFilterBar_RefreshRequested() Handles workspaceFilterBar.RefreshRequested
         ' Clears all cached snapshots so the reload fetches fresh data. The current page is kept.
-        VelratoWorkspaceAnalyticsSnapshotCache.InvalidateAll()
+        SilaWorkspaceAnalyticsSnapshotCache.InvalidateAll()
         RaiseReload(False)
     End Sub
 
     Private Sub btnErrorRetry_Click(sender As Object, e As EventArgs) Handles btnErrorRetry.Click
-        VelratoWorkspaceAnalyticsSnapshotCache.InvalidateAll()
+        SilaWorkspaceAnalyticsSnapshotCache.InvalidateAll()
         RaiseReload(False)
     End Sub
 

@@ -306,7 +306,7 @@ Public NotInheritable Class VelratoBranchProfileStore
     Private Shared Function ReadFile(path As String) As List(Of SilaBranchProfileRecord)
         Dim json As Byte() = ProtectedData.Unprotect(File.ReadAllBytes(path), Entropy, DataProtectionScope.LocalMachine)
         Using stream As New MemoryStream(json)
-            Dim box = TryCast(New DataContractJsonSerializer(GetType(VelratoBranchProfileFile)).ReadObject(stream), VelratoBranchProfileFile)
+            Dim box = TryCast(New DataContractJsonSerializer(GetType(SilaBranchProfileFile)).ReadObject(stream), SilaBranchProfileFile)
             If box Is Nothing OrElse box.Items Is Nothing Then Return New List(Of SilaBranchProfileRecord)()
             box.Items.RemoveAll(Function(r) r Is Nothing OrElse String.IsNullOrWhiteSpace(r.CompanyDatabase))
             Return box.Items
@@ -349,8 +349,8 @@ Public NotInheritable Class VelratoBranchProfileStore
         EnsureFolder(Root)
         Dim json As Byte()
         Using stream As New MemoryStream()
-            Dim box As New VelratoBranchProfileFile With {.Items = items}
-            Call New DataContractJsonSerializer(GetType(VelratoBranchProfileFile)).WriteObject(stream, box)
+            Dim box As New SilaBranchProfileFile With {.Items = items}
+            Call New DataContractJsonSerializer(GetType(SilaBranchProfileFile)).WriteObject(stream, box)
             json = stream.ToArray()
         End Using
         Dim path As String = FilePath

@@ -60,9 +60,9 @@ Partial Public NotInheritable Class VelratoInventoryValuationReplayService
         Next
         ' Runs after every update and insert so tagging, validation and refresh see the final set
         ' of lines.
-        VelratoDimensionTags.ApplyInvoiceDimensions(con, tx, plan.Invoice, plan.Sheet, False, True)
+        SilaDimensionTags.ApplyInvoiceDimensions(con, tx, plan.Invoice, plan.Sheet, False, True)
         VelratoInvoiceDocumentPostingService.ValidateJournal(con, tx, plan.Qaid)
-        VelratoInventoryAtomicOperations.RefreshJournal(plan.Qaid, con, tx)
+        SilaInventoryAtomicOperations.RefreshJournal(plan.Qaid, con, tx)
     End Sub
 
     ''' <summary>

@@ -678,7 +678,7 @@ Public NotInheritable Class VelratoReceiptsWorkspaceDataService
             "WHERE ISNULL(s.Del,0)<>1 AND s.DocumentType IN (" & typeList & ")" &
             BuildSheetPermissionFilter("s.SheetID") & branchCondition &
             " ORDER BY " & If(branchOrderKey <> "0", branchOrderKey & ",", "") &
-            VelratoDocumentTypeNames.DisplayOrderSql("s.DocumentType") & ",s.SheetID"
+            SilaDocumentTypeNames.DisplayOrderSql("s.DocumentType") & ",s.SheetID"
 
         ' The key includes the user, type list, branch, permission stamp and branch condition. A
         ' change to any of them reads a fresh cache entry instead of a stale book list.

@@ -739,7 +739,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
                 adminRoute = VelratoAiAdminCredential.ResolveRoute()
                 If adminRoute Is Nothing Then Throw New InvalidOperationException("وضع الإدارة غير مهيأ على هذا الجهاز.")
             Else
-                Dim decision = VelratoAiQuotaService.EvaluateExecution("", logContext, turn.Prompt)
+                Dim decision = SilaAiQuotaService.EvaluateExecution("", logContext, turn.Prompt)
                 If decision Is Nothing OrElse Not decision.CanExecute OrElse decision.IsBlocked OrElse decision.IsAiDisabled Then
                     Throw New VelratoAiQuotaException(If(decision Is Nothing, "تعذر التحقق من الحصة.", decision.MessageText), "studio_quota", Nothing)
                 End If
@@ -959,7 +959,7 @@ Friend NotInheritable Class VelratoReportStudioAnalyst
     ''' </summary>
     Private Shared Sub Log(context As VelratoReportStudioContext, turn As Turn, outcome As VelratoReportStudioAnalystOutcome)
         Try
-            VelratoAiRuntimeLogger.WriteRuntimeEvent("STUDIO_ANALYST_TURN", "", New Dictionary(Of String, Object) From {
+            SilaAiRuntimeLogger.WriteRuntimeEvent("STUDIO_ANALYST_TURN", "", New Dictionary(Of String, Object) From {
                 {"user_no", context.Actor}, {"kind", outcome.Kind}, {"model_calls", outcome.ModelCalls},
                 {"tool_calls", outcome.ToolCalls}, {"cost_usd", outcome.CostUsd}, {"elapsed_ms", outcome.ElapsedMs},
                 {"query", turn.LastIsQuery}, {"rows", If(turn.LastTable Is Nothing, 0, turn.LastTable.Rows.Count)}})

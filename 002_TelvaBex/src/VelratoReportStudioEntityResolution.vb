@@ -203,15 +203,15 @@ Friend NotInheritable Class VelratoReportStudioEntityResolution
     Friend Shared Function Lookup(context As VelratoReportStudioContext, kind As String, term As String, knownId As Long?, Optional selectedPeriod As Long? = Nothing) As JArray
         VelratoReportStudioService.Demand(context)
         Using VelratoReportStudioService.EnterActor(context)
-            If kind = "branch" AndAlso Not VelratoBranchSession.FeatureEnabledStrict() Then Return New JArray
-            If kind = "project" AndAlso Not VelratoReportDimensions.ProjectsVisible() Then Return New JArray
+            If kind = "branch" AndAlso Not SilaBranchSession.FeatureEnabledStrict() Then Return New JArray
+            If kind = "project" AndAlso Not SilaReportDimensions.ProjectsVisible() Then Return New JArray
             Dim lockedCost As Long? = Nothing
             If kind = "cost" Then
                 lockedCost = VelratoReportStudioDimensionValidation.ResolveCost(context, Nothing)
                 ' A user who may not change the cost centre sees only the locked one. With no
                 ' locked cost centre, nothing is listed.
                 If Not context.ReportAllowed("ChangeTreeCost") AndAlso Not lockedCost.HasValue Then Return New JArray
-                If Not lockedCost.HasValue AndAlso Not VelratoReportDimensions.CostCentersVisible() Then Return New JArray
+                If Not lockedCost.HasValue AndAlso Not SilaReportDimensions.CostCentersVisible() Then Return New JArray
             End If
             Dim source As String, extraFilter = ""
             If kind = "branch" Then
@@ -242,7 +242,7 @@ Friend NotInheritable Class VelratoReportStudioEntityResolution
                     Case "branch" : source = "SELECT BranchID Id,BranchName Name,BranchNo Number,N'' ParentName FROM dbo.TblBranch WHERE ISNULL(Del,0)<>1"
                     Case "cost" : source = "SELECT TreeCostID Id,TreeCostName Name,TreeCostNo Number,N'' ParentName FROM dbo.TblTreeCost WHERE ISNULL(Del,0)<>1" & If(UserFlag(context, "ShowHideTreeCost"), "", " AND ISNULL(HideTreeCost,0)=0")
                     Case "project" : source = "SELECT ProjectID Id,ProjectName Name,ProjectNo Number,N'' ParentName FROM dbo.TblProject WHERE ISNULL(Del,0)<>1"
-                    Case "item" : source = "SELECT a.ItemID Id,a.ItemName Name,ISNULL(a.ItemCode,N'') Number,N'' ParentName FROM dbo.TblItem a WHERE ISNULL(a.Del,0)<>1" & VelratoItemMasterQueryHelper.StandardItemFilter(context.Source, "a")
+                    Case "item" : source = "SELECT a.ItemID Id,a.ItemName Name,ISNULL(a.ItemCode,N'') Number,N'' ParentName FROM dbo.TblItem a WHERE ISNULL(a.Del,0)<>1" & SilaItemMasterQueryHelper.StandardItemFilter(context.Source, "a")
                     Case "store" : source = "SELECT StoreID Id,StoreName Name,N'' Number,N'' ParentName FROM dbo.TblStore"
                     Case Else : Return New JArray
                 End Select

@@ -122,7 +122,7 @@ Friend NotInheritable Class VelratoReportStudioFreeQuery
     Private Shared Sub Log(ctx As VelratoReportStudioContext, purpose As String, sql As String, succeeded As Boolean, rows As Integer, errorText As String)
         ' Log fields are capped: purpose at 200, SQL at 4000 and error at 300 characters. user_no
         ' is -1 when there is no context.
-        VelratoAiRuntimeLogger.WriteRuntimeEvent("STUDIO_FREE_QUERY", "", New Dictionary(Of String, Object) From {
+        SilaAiRuntimeLogger.WriteRuntimeEvent("STUDIO_FREE_QUERY", "", New Dictionary(Of String, Object) From {
             {"user_no", If(ctx Is Nothing, -1L, ctx.Actor)},
             {"purpose", Truncate(If(purpose, ""), MaxPurposeLength)},
             {"sql", Truncate(If(sql, ""), 4000)},

@@ -63,7 +63,7 @@ Friend NotInheritable Class VelratoReportStudioRenderer
         ' Demand runs again after both exports are built. If it throws, Capture is skipped and
         ' nothing is delivered.
         VelratoReportStudioService.Demand(context)
-        VelratoReportStudioDelivery.Capture(context, output)
+        SilaReportStudioDelivery.Capture(context, output)
         ' These two keys are set after Capture, so output.Json has neither of them while Capture
         ' runs.
         output.Json("run_id") = output.RunID.ToString("D")

@@ -93,10 +93,10 @@ Friend NotInheritable Class VelratoReportStudioTemplates
         If New Long() {8, 9, 19, 20}.Contains(document) Then
             family = "receipt"
             report = "RptEsal"
-            permissionKey=VelratoPermissionCatalog.ReceiptPermissionKey(document,"Print")
+            permissionKey=SilaPermissionCatalog.ReceiptPermissionKey(document,"Print")
         ElseIf New Long() {1, 2, 3, 4, 5, 6, 10, 13, 14, 15, 16, 17, 18}.Contains(document) Then
             family = "invoice"
-            permissionKey=VelratoPermissionCatalog.DocumentPermissionKey(document,"Print")
+            permissionKey=SilaPermissionCatalog.DocumentPermissionKey(document,"Print")
             ' ProgramSnapshot must hold at least one row, because Rows(0) throws on an empty
             ' table.
             Dim settings = context.ProgramSnapshot.Rows(0)
@@ -117,7 +117,7 @@ Friend NotInheritable Class VelratoReportStudioTemplates
         ' this book.
         If String.IsNullOrWhiteSpace(permissionKey) OrElse
            Not VelratoPermissionEvaluator.EvaluateFor(context.Subject, permissionKey, False).ExecuteAllowed Then Return Nothing
-        Dim definition = VelratoPermissionCatalog.Find(permissionKey)
+        Dim definition = SilaPermissionCatalog.Find(permissionKey)
         If definition Is Nothing Then Return Nothing
         Dim printScope = VelratoPermissionEvaluator.ResourceScopePredicateFor(context.Subject,definition.ResourceKey, "Print")
         If printScope.Failed OrElse printScope.BoundUserNo <> context.Actor Then 

@@ -230,7 +230,7 @@ Partial Public NotInheritable Class VelratoWebRequests
             RequireStandardItemCard(prog)
             host.DefaultUnitName = CardDefaultUnit(prog, "", 0)
             host.CanCreateItems = True
-            setup.Profile = New VelratoItemImportProfile()
+            setup.Profile = New SilaItemImportProfile()
         ElseIf key = "accounts" Then
             ImportPrepareAccounts(c, tx, user, context, setup)
             setup.Profile = New VelratoTreeImportProfile()
@@ -298,7 +298,7 @@ Partial Public NotInheritable Class VelratoWebRequests
     Private Shared Sub ImportPrepareInvoice(c As SqlConnection, tx As SqlTransaction, user As WebUser, context As JObject, setup As ImportSetup)
         Dim kindName As String = Text(context, "kind", 30, "context.kind"), kind As Integer
         If Not ImportInvoiceKinds.TryGetValue(kindName, kind) Then Throw New SilaWebRejection("WEB_SMART_IMPORT_PROFILE_INVALID", "context.kind")
-        Demand(user, VelratoPermissionCatalog.DocumentPermissionKey(kind, "access"), "context.kind")
+        Demand(user, SilaPermissionCatalog.DocumentPermissionKey(kind, "access"), "context.kind")
         Dim sheetRow As DataRow = Sheet(c, tx, user, Id(context, "sheet_id", "context.sheet_id", True), kind), sheetID As Integer = Convert.ToInt32(NumberOf(sheetRow, "SheetID"))
         Dim storeID As Integer = Id(context, "store_id", "context.store_id", False)
         ' A missing or non-positive store ID falls back to the user's own store.
@@ -368,7 +368,7 @@ Partial Public NotInheritable Class VelratoWebRequests
     Private Shared Sub ImportPrepareReceipts(c As SqlConnection, tx As SqlTransaction, user As WebUser, context As JObject, setup As ImportSetup)
         Dim kindName As String = Text(context, "kind", 30, "context.kind"), kind As Integer
         If Not ImportReceiptKinds.TryGetValue(kindName, kind) Then Throw New SilaWebRejection("WEB_SMART_IMPORT_PROFILE_INVALID", "context.kind")
-        Dim permission As String = VelratoPermissionCatalog.ReceiptPermissionKey(kind, "create")
+        Dim permission As String = SilaPermissionCatalog.ReceiptPermissionKey(kind, "create")
         ' An empty permission key means the receipt kind has no create permission, so the request
         ' is denied.
         If permission = "" Then Throw New SilaWebRejection("WEB_PERMISSION_DENIED", "kind")

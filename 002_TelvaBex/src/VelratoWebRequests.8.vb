@@ -340,7 +340,7 @@ Partial Public NotInheritable Class VelratoWebRequests
                 If isClaim AndAlso Not statement Then
                     amount = ReadNativeClaimAmount(connectionString, user, account, toDate, currency)
                 Else
-                    nativeStatement = VelratoScopedAccountBalance.ReadWebStatement(
+                    nativeStatement = SilaScopedAccountBalance.ReadWebStatement(
                         connectionString, user.Dims.SessionID, user.UserNo, account.TreeID,
                         fromDate, toDate, Nothing, 0, Nothing, Nothing, "accounting.accountmovement", False, True)
                     amount = nativeStatement.Amount(0, "__Number_TreeMelsavel") + nativeStatement.Amount(1, "__Number_TreeMelsavel")

@@ -123,8 +123,8 @@ Partial Public NotInheritable Class VelratoWebRequests
     Friend Shared Function BatchApproveRightKey(ByVal serviceKind As String, ByVal documentType As Integer) As String
         If serviceKind = "workorder.delete" Then Return WorkOrderDeleteRightKey
         If serviceKind = BatchBranchDocService Then Return BranchDocApproveKey(documentType)
-        If serviceKind = "invoice.approve" Then Return VelratoPermissionCatalog.DocumentPermissionKey(documentType, "approve")
-        If serviceKind = "receipt.approve" Then Return VelratoPermissionCatalog.ReceiptPermissionKey(documentType, "approve")
+        If serviceKind = "invoice.approve" Then Return SilaPermissionCatalog.DocumentPermissionKey(documentType, "approve")
+        If serviceKind = "receipt.approve" Then Return SilaPermissionCatalog.ReceiptPermissionKey(documentType, "approve")
         If serviceKind = "financialtxn.approve" Then Return FinancialTxnKey("approve")
         If serviceKind = BatchCountService Then Return CountApproveKey
         If serviceKind = BatchShiftService Then Return "shifts.close.access"

@@ -41,7 +41,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
             ' later by queue and resource checks, so it can turn false after creation.
             Dim ownerEntitled = CreateOwnerEntitlement(selectedLicense, authenticatedUser)
             Dim currentBarPermission As Func(Of Boolean) = Function() VelratoWhatsAppAccessPolicy.HasCurrentBarPermission(authenticatedUser)
-            Dim access = VelratoWhatsAppCenterPresenter.EvaluateAccess(
+            Dim access = SilaWhatsAppCenterPresenter.EvaluateAccess(
                 authenticatedUser,
                 ownerEntitled(),
                 currentBarPermission())
@@ -65,7 +65,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
             End If
             ' Runs after the credential check, so a missing credential fails without changing the
             ' schema. It runs before any repository below reads the WhatsApp tables.
-            VelratoWhatsAppMigrationService.EnsureSchema(connectionString)
+            SilaWhatsAppMigrationService.EnsureSchema(connectionString)
             Dim databaseIdentity = BuildDatabaseIdentity(connectionString)
             Dim deviceFingerprint = BuildDeviceFingerprint(databaseIdentity)
             ' One machine-wide directory per database identity, named by its SHA-256 hex, so
@@ -178,7 +178,7 @@ Public NotInheritable Class VelratoWhatsAppRuntimeComposition
                                                        selection As SilaLicenseWork,
                                                        entitlement As Func(Of Boolean)) As VelratoWhatsAppResourceAuthorization
         ' Legacy licences get no per-phone resource authorization.
-        If selection.Route = VelratoLicenseRoute.Legacy Then Return Nothing
+        If selection.Route = SilaLicenseRoute.Legacy Then Return Nothing
         ' The outer instance's two phone checks always return False. Real per-phone decisions come
         ' from the instance the factory below builds.
         Return New VelratoWhatsAppResourceAuthorization(

@@ -1249,7 +1249,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
         End If
 
         ' A cost-centre restriction applies only when the session returns a positive id.
-        Dim costCentreId = VelratoBranchSession.UserCostCentreFilter()
+        Dim costCentreId = SilaBranchSession.UserCostCentreFilter()
         If costCentreId > 0 Then
             text.Append(" AND ISNULL(").Append(alias_).Append("TreeCostID,0)=").Append(costCentreId.ToString(CultureInfo.InvariantCulture))
         End If
@@ -1273,7 +1273,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                "workorders.production"}) Then
             text.Append(" AND ISNULL(").Append(alias_).Append("SaveUser,0)=").Append(userId.ToString(CultureInfo.InvariantCulture))
         End If
-        Dim costCentreId = VelratoBranchSession.UserCostCentreFilter()
+        Dim costCentreId = SilaBranchSession.UserCostCentreFilter()
         If costCentreId > 0 Then
             text.Append(" AND ISNULL(").Append(alias_).Append("TreeCostID,0)=").Append(costCentreId.ToString(CultureInfo.InvariantCulture))
         End If
@@ -1439,7 +1439,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
                       branchCondition &
                   " ORDER BY " &
                       If(branchOrder <> "0", branchOrder & ",", "") &
-                      VelratoDocumentTypeNames.DisplayOrderSql("s.DocumentType") & ",s.SheetID"
+                      SilaDocumentTypeNames.DisplayOrderSql("s.DocumentType") & ",s.SheetID"
         ' The cache key carries the user/role identity, the type list, the branch, the permission
         ' stamp and the branch condition. A change in any of these reads fresh data.
         Return Await VelratoReadOnlyDataLoader.GetCachedDataTableAsync(
@@ -1724,7 +1724,7 @@ Public NotInheritable Class VelratoSalesWorkspaceDataService
         ' Otherwise it falls through to the stock-document analysis filtered by the same document
         ' type.
         If context.Mode = VelratoWorkspaceDashboardMode.Manufacturing AndAlso
-           VelratoRuntimeSchemaInspector.HasDatabaseColumn("TblGarmetraAmal", "GarmetraAmalState") Then
+           SilaRuntimeSchemaInspector.HasDatabaseColumn("TblGarmetraAmal", "GarmetraAmalState") Then
             Return Await LoadManufacturingAnalyticsAsync(context, cancellationToken)
         End If
 
