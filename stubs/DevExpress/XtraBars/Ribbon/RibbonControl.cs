@@ -239,8 +239,21 @@ namespace DevExpress.XtraBars.Ribbon
         public object Tag { get; set; }
         public RibbonPageGroupCollection Groups { get; }
         public RibbonPageImageOptions ImageOptions { get; } = new RibbonPageImageOptions();
-        public Collection<object> ReduceOperations { get; } = new Collection<object>();
+        public Collection<ReduceOperation> ReduceOperations { get; } = new Collection<ReduceOperation>();
         internal void Changed() { Ribbon?.ScheduleRebuild(); }
+    }
+
+    public enum ReduceOperationType { LargeButtons, SmallButtonsWithText, ButtonGroups, Gallery, CollapseGroup }
+    public enum ReduceOperationBehavior { Default, Single, UntilAvailable }
+
+    /// <summary>How a group shrinks when the ribbon is narrow; kept as set (the tabs here do not shrink).</summary>
+    public class ReduceOperation
+    {
+        public RibbonPageGroup Group { get; set; }
+        public ReduceOperationType Operation { get; set; }
+        public ReduceOperationBehavior Behavior { get; set; }
+        public int ItemLinkIndex { get; set; }
+        public int ItemLinksCount { get; set; }
     }
 
     public class RibbonPageGroupCollection : Collection<RibbonPageGroup>

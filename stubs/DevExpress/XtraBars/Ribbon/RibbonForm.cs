@@ -1,10 +1,10 @@
-// Stands in for DevExpress.XtraBars.Ribbon.RibbonForm: a plain Form that knows its ribbon and status bar.
+// Stands in for DevExpress.XtraBars.Ribbon.RibbonForm: a form (an XtraForm, so a WinForms Form) that knows its ribbon and status bar.
 using System.Linq;
 using System.Windows.Forms;
 
 namespace DevExpress.XtraBars.Ribbon
 {
-    public class RibbonForm : Form
+    public class RibbonForm : XtraEditors.XtraForm
     {
         private RibbonControl ribbon;
         private RibbonStatusBar statusBar;
