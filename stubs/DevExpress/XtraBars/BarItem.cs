@@ -171,7 +171,7 @@ namespace DevExpress.XtraBars
             var b = new ToolStripSplitButton();
             Fill(b, link);
             b.ButtonClick += (s, e) => { if (ActAsDropDown) b.ShowDropDown(); else PerformClick(link); };
-            b.DropDownOpening += (s, e) => { b.DropDownItems.Clear(); menu.FillMenu(b.DropDownItems); };
+            b.DropDownOpening += (s, e) => menu.FillMenu(b.DropDownItems);
             b.DropDownItems.Add(new ToolStripSeparator());
             return b;
         }
@@ -286,7 +286,7 @@ namespace DevExpress.XtraBars
         {
             var d = new ToolStripDropDownButton();
             Fill(d, link);
-            d.DropDownOpening += (s, e) => { PerformClick(link); d.DropDownItems.Clear(); PopupMenuBase.Fill(d.DropDownItems, ItemLinks); };
+            d.DropDownOpening += (s, e) => { PerformClick(link); PopupMenuBase.Fill(d.DropDownItems, ItemLinks); };
             d.DropDownItems.Add(new ToolStripSeparator());
             return d;
         }
@@ -296,7 +296,7 @@ namespace DevExpress.XtraBars
             var m = new ToolStripMenuItem();
             Fill(m, link);
             PopupMenuBase.Fill(m.DropDownItems, ItemLinks);
-            m.DropDownOpening += (s, e) => { m.DropDownItems.Clear(); PopupMenuBase.Fill(m.DropDownItems, ItemLinks); };
+            m.DropDownOpening += (s, e) => PopupMenuBase.Fill(m.DropDownItems, ItemLinks);
             return m;
         }
     }

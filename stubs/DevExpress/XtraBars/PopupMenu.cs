@@ -67,8 +67,11 @@ namespace DevExpress.XtraBars
 
         internal void FillMenu(ToolStripItemCollection target) => Fill(target, ItemLinks);
 
+        /// <summary>Replaces the entries with one per link (the old entries are disposed, which unbinds them).</summary>
         internal static void Fill(ToolStripItemCollection target, BarItemLinkCollection links)
         {
+            foreach (var old in target.Cast<ToolStripItem>().ToList()) old.Dispose();
+            target.Clear();
             foreach (var link in links)
             {
                 if (link.Item == null) continue;
