@@ -18,11 +18,30 @@ namespace DevExpress.XtraEditors
             Controls.Add(box);
             Forward(box);
             box.TextChanged += (s, e) => OnBoxTextChanged();
+            box.MouseUp += (s, e) => { if (e.Button == MouseButtons.Right) ShowMenu(e.Location); };
+            box.ContextMenuStrip = new ContextMenuStrip();
+        }
+
+        public event BeforeShowMenuEventHandler BeforeShowMenu;
+
+        /// <summary>The edit menu (cut, copy, paste, select all); BeforeShowMenu handlers may add to it before it shows.</summary>
+        private void ShowMenu(Point location)
+        {
+            var menu = new Utils.Menu.DXPopupMenu();
+            menu.Items.Add(new Utils.Menu.DXMenuItem("Cut", (s, e) => box.Cut()) { Enabled = !box.ReadOnly && box.SelectionLength > 0 });
+            menu.Items.Add(new Utils.Menu.DXMenuItem("Copy", (s, e) => box.Copy()) { Enabled = box.SelectionLength > 0 });
+            menu.Items.Add(new Utils.Menu.DXMenuItem("Paste", (s, e) => box.Paste()) { Enabled = !box.ReadOnly });
+            menu.Items.Add(new Utils.Menu.DXMenuItem("Select All", (s, e) => box.SelectAll()) { BeginGroup = true });
+            var args = new BeforeShowMenuEventArgs(menu, location);
+            BeforeShowMenu?.Invoke(this, args);
+            Properties.RaiseBeforeShowMenu(this, args);
+            if (menu.Items.Count > 0) menu.ShowPopup(box, location);
         }
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemTextEdit();
         public new RepositoryItemTextEdit Properties => (RepositoryItemTextEdit)base.Properties;
         /// <summary>The TextBox that takes the typing.</summary>
         public TextBox MaskBox => box;
+        protected override Control AppearanceTarget => box;
         public Control Editor => box;
 
         public override string Text { get => box.Text; set => box.Text = value ?? ""; }
@@ -86,19 +105,16 @@ namespace DevExpress.XtraEditors
             box.UseSystemPasswordChar = p.UseSystemPasswordChar;
             box.PasswordChar = p.PasswordChar;
             box.CharacterCasing = p.CharacterCasing;
-            box.Font = Font;
             var h = p.Appearance.TextOptions.HAlignment;
             box.TextAlign = h == HorzAlignment.Center ? HorizontalAlignment.Center : h == HorzAlignment.Far ? HorizontalAlignment.Right : HorizontalAlignment.Left;
-            if (p.Appearance.Options.UseForeColor && !p.Appearance.ForeColor.IsEmpty) box.ForeColor = p.Appearance.ForeColor;
-            if (p.Appearance.Options.UseBackColor && !p.Appearance.BackColor.IsEmpty) box.BackColor = p.Appearance.BackColor;
             if (string.IsNullOrEmpty(ToolTip) == false) SharedTips.SetToolTip(box, ToolTip);
         }
 
         protected override void OnGotFocus(EventArgs e) { base.OnGotFocus(e); if (!box.Focused && box.CanFocus) box.Focus(); }
         protected override void OnEnabledChanged(EventArgs e) { base.OnEnabledChanged(e); box.Enabled = Enabled; }
-        protected override void OnBackColorChanged(EventArgs e) { base.OnBackColorChanged(e); box.BackColor = BackColor; }
-        protected override void OnForeColorChanged(EventArgs e) { base.OnForeColorChanged(e); box.ForeColor = ForeColor; }
-        protected override void OnFontChanged(EventArgs e) { base.OnFontChanged(e); box.Font = Font; }
+        /// <summary>Colours belong to the text box (a TextBox keeps its own, not the parent's).</summary>
+        public override Color BackColor { get => box.BackColor; set => box.BackColor = value; }
+        public override Color ForeColor { get => box.ForeColor; set => box.ForeColor = value; }
         protected override void OnRightToLeftChanged(EventArgs e) { base.OnRightToLeftChanged(e); box.RightToLeft = RightToLeft; }
         protected override void SetBoundsCore(int x, int y, int width, int height, BoundsSpecified specified)
         {

@@ -50,6 +50,7 @@ namespace DevExpress.Utils.Menu
         public DXMenuCheckItem(string caption) : base(caption) { }
         public DXMenuCheckItem(string caption, bool check) : base(caption) { isChecked = check; }
         public DXMenuCheckItem(string caption, bool check, Image image, EventHandler checkedChanged) : base(caption) { isChecked = check; Image = image; if (checkedChanged != null) CheckedChanged += checkedChanged; }
+        public bool CloseMenuOnClick { get; set; } = true;
         public bool Checked { get => isChecked; set { if (isChecked == value) return; isChecked = value; CheckedChanged?.Invoke(this, EventArgs.Empty); } }
         public event EventHandler CheckedChanged;
         protected override void OnClick() { Checked = !Checked; base.OnClick(); }
@@ -74,6 +75,7 @@ namespace DevExpress.Utils.Menu
     public class DXPopupMenu : DXSubMenuItem
     {
         public DXPopupMenu() { }
+        public DXPopupMenu(DPI.ScaleHelper scaleHelper) { }
         public DXPopupMenu(EventHandler beforePopup) { if (beforePopup != null) BeforePopup += beforePopup; }
         public MenuViewType MenuViewType { get; set; }
         public bool IsRightToLeft { get; set; }
