@@ -47,7 +47,7 @@ namespace DevExpress.XtraBars.Alerter
 
         public void Show(Form owner, string caption, string text)
         {
-            var rtl = owner != null && owner.RightToLeft == RightToLeft.Yes;
+            var rtl = AppearanceText.TextOptions.RightToLeft || (owner != null && owner.RightToLeft == RightToLeft.Yes);
             var form = new AlertForm(caption, text, rtl);
             var area = owner != null && owner.IsHandleCreated ? owner.Bounds : Screen.PrimaryScreen.WorkingArea;
             form.Location = new Point(area.Right - form.Width - 8, area.Bottom - form.Height - 8);
