@@ -21,7 +21,7 @@ Partial Class FrmArchiveDiagnostics
         For i = 0 To names.Length - 1
             view.Columns.Add(New DevExpress.XtraGrid.Columns.GridColumn() With {.FieldName = names(i), .Caption = captions(i), .Visible = True, .VisibleIndex = i, .Width = If(i = 3, 510, 120)})
         Next
-        VelratoGridAlignment.CenterAllColumns(view)
+        SilaGridAlignment.CenterAllColumns(view)
         Me.DiagnosticGrid.MainView = view
         Me.Controls.Add(Me.DiagnosticGrid)
         Me.Controls.Add(Me.Caption)

@@ -28,7 +28,7 @@ Partial Class FrmArchivePrepareBatch
         fileName.OptionsColumn.AllowEdit = False
         Me.BatchView.Columns.Add(fileName)
         Me.BatchView.Columns.Add(New DevExpress.XtraGrid.Columns.GridColumn() With {.FieldName = "PrepareContent", .Caption = "تجهيز المحتوى للبحث", .Visible = True, .VisibleIndex = 1, .Width = 180})
-        VelratoGridAlignment.CenterAllColumns(Me.BatchView)
+        SilaGridAlignment.CenterAllColumns(Me.BatchView)
 
         Dim actionsPanel As New DevExpress.XtraEditors.PanelControl() With {.Dock = System.Windows.Forms.DockStyle.Bottom, .Height = 49}
         Me.SaveOnly = New DevExpress.XtraEditors.SimpleButton() With {.Text = "حفظ الملفات فقط"}

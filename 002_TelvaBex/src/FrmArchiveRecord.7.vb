@@ -117,7 +117,7 @@ Partial Public Class FrmArchiveRecord
                 .Width = 80
             }
         })
-        VelratoGridAlignment.CenterAllColumns(Me.NotesView)
+        SilaGridAlignment.CenterAllColumns(Me.NotesView)
 
         Me.EventsGrid = New DevExpress.XtraGrid.GridControl With {
             .Dock = DockStyle.Fill
@@ -165,7 +165,7 @@ Partial Public Class FrmArchiveRecord
                 .Width = 130
             }
         })
-        VelratoGridAlignment.CenterAllColumns(Me.EventsView)
+        SilaGridAlignment.CenterAllColumns(Me.EventsView)
 
         Me.NoteInput = New DevExpress.XtraEditors.MemoEdit() With {
             .Name = "NoteInput",

@@ -41,7 +41,7 @@ Partial Class FrmArchiveVersions
         Me.VersionsView.Appearance.GroupFooter.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Center
         Me.VersionsView.Appearance.GroupFooter.Options.UseTextOptions = True
         Me.VersionsView.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {New DevExpress.XtraGrid.Columns.GridColumn() With {.FieldName = "VersionNumber", .Caption = "الإصدار", .Visible = True, .VisibleIndex = 0, .Width = 70}, New DevExpress.XtraGrid.Columns.GridColumn() With {.FieldName = "Description", .Caption = "وصف التعديل", .Visible = True, .VisibleIndex = 1, .Width = 400}, New DevExpress.XtraGrid.Columns.GridColumn() With {.FieldName = "UserName", .Caption = "المستخدم", .Visible = True, .VisibleIndex = 2, .Width = 150}, New DevExpress.XtraGrid.Columns.GridColumn() With {.FieldName = "CreatedAt", .Caption = "الوقت", .Visible = True, .VisibleIndex = 3, .Width = 160}})
-        VelratoGridAlignment.CenterAllColumns(Me.VersionsView)
+        SilaGridAlignment.CenterAllColumns(Me.VersionsView)
         Dim buttons As System.Windows.Forms.FlowLayoutPanel = New System.Windows.Forms.FlowLayoutPanel With {.Dock = System.Windows.Forms.DockStyle.Top, .AutoSize = True, .WrapContents = True, .RightToLeft = System.Windows.Forms.RightToLeft.Yes}
         Me.CompareVersions = New DevExpress.XtraEditors.SimpleButton() With {.Text = "مقارنة"}
         Me.CompareVersions.Size = New System.Drawing.Size(100, 36)

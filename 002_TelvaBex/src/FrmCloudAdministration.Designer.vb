@@ -150,7 +150,7 @@ Partial Class FrmCloudAdministration
         Me.companiesView.Columns.Add(colStatus)
         Dim colExpiry As New DevExpress.XtraGrid.Columns.GridColumn() With {.FieldName = "TrialExpiresUtc", .Caption = "انتهاء التجربة", .Visible = True, .Width = 160}
         Me.companiesView.Columns.Add(colExpiry)
-        VelratoGridAlignment.CenterAllColumns(Me.companiesView)
+        SilaGridAlignment.CenterAllColumns(Me.companiesView)
         Me.companiesView.OptionsBehavior.Editable = False
         Me.companiesView.OptionsDetail.EnableMasterViewMode = False
         Me.companiesView.OptionsView.ShowGroupPanel = False

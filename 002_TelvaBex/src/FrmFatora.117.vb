@@ -66,7 +66,7 @@ Partial Public Class FrmFatora
                         Throw New InvalidOperationException("العمود «" & detailColumn.Caption & "» ليس من بيانات النسخة المحفوظة؛ لا يمكن طباعته من المسودة.")
                     End If
                     Dim exportColumn = details.Columns.AddVisible(fieldName, detailColumn.Caption)
-                    VelratoGridAlignment.CenterColumn(exportColumn)
+                    SilaGridAlignment.CenterColumn(exportColumn)
                     exportColumn.Width = detailColumn.Width
                     exportColumn.VisibleIndex = detailColumn.VisibleIndex
                     exportColumn.DisplayFormat.FormatType = detailColumn.DisplayFormat.FormatType

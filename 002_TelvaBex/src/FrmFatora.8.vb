@@ -57,7 +57,7 @@ Partial Public Class FrmFatora
     Private Function AddInvoiceExpenseColumn(ByVal field As String, ByVal caption As String, ByVal format As String) As DevExpress.XtraGrid.Columns.GridColumn
         Dim column = GridView1.Columns.ColumnByFieldName(field)
         If column Is Nothing Then column = GridView1.Columns.AddField(field)
-        VelratoGridAlignment.CenterColumn(column)
+        SilaGridAlignment.CenterColumn(column)
         column.Caption = caption
         column.DisplayFormat.FormatType = DevExpress.Utils.FormatType.Numeric
         column.DisplayFormat.FormatString = format

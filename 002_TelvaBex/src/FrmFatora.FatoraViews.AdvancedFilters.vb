@@ -521,7 +521,7 @@ ByVal fastEdit As Boolean)
                 column.AppearanceCell.Options.UseTextOptions = True
                 column.AppearanceCell.TextOptions.VAlignment =
                     DevExpress.Utils.VertAlignment.Center
-                VelratoGridAlignment.CenterColumn(column)
+                SilaGridAlignment.CenterColumn(column)
                 If columnName.EndsWith("Quantity") Then
                     column.DisplayFormat.FormatType =
                         DevExpress.Utils.FormatType.Numeric

@@ -65,7 +65,7 @@ Partial Public Class FrmRoomHajeHaraka
             newColumn.ColumnEdit = memoEdit
 
             GridView1.Columns.Add(newColumn)
-            VelratoGridAlignment.CenterColumn(newColumn)
+            SilaGridAlignment.CenterColumn(newColumn)
             currentDate = currentDate.AddDays(1)
 
         Next

@@ -30,10 +30,10 @@ Partial Public Class FrmScanner
         FolderGrid.MainView = FolderView
 
         FolderView.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {entityColumn, descColumn, thumbColumn, checkedColumn})
-        VelratoGridAlignment.CenterColumn(entityColumn)
-        VelratoGridAlignment.CenterColumn(descColumn)
-        VelratoGridAlignment.CenterColumn(thumbColumn)
-        VelratoGridAlignment.CenterColumn(checkedColumn)
+        SilaGridAlignment.CenterColumn(entityColumn)
+        SilaGridAlignment.CenterColumn(descColumn)
+        SilaGridAlignment.CenterColumn(thumbColumn)
+        SilaGridAlignment.CenterColumn(checkedColumn)
         ' The grid's rows must expose Caption, Description, Thumbnail and Checked for this view,
         ' and Name, Description and SavedAt for the details view.
         FolderView.ColumnSet.TextColumn = entityColumn
@@ -56,7 +56,7 @@ Partial Public Class FrmScanner
         FolderDetails.OptionsView.ColumnAutoWidth = True
         FolderDetails.OptionsSelection.EnableAppearanceFocusedCell = False
         FolderDetails.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {New DevExpress.XtraGrid.Columns.GridColumn() With {.FieldName = "Name", .Caption = "الاسم", .Visible = True, .VisibleIndex = 0, .Width = 300}, New DevExpress.XtraGrid.Columns.GridColumn() With {.FieldName = "Description", .Caption = "النوع والحالة", .Visible = True, .VisibleIndex = 1, .Width = 200}, New DevExpress.XtraGrid.Columns.GridColumn() With {.FieldName = "SavedAt", .Caption = "التاريخ", .Visible = True, .VisibleIndex = 2, .Width = 130}})
-        VelratoGridAlignment.CenterAllColumns(FolderDetails)
+        SilaGridAlignment.CenterAllColumns(FolderDetails)
         ' The HAlignment values only take effect while UseTextOptions is True.
         FolderDetails.Appearance.HeaderPanel.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
         FolderDetails.Appearance.HeaderPanel.Options.UseTextOptions = True

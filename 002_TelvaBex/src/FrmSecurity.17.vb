@@ -36,10 +36,10 @@ Partial Class FrmSecurity
         Dim colFunctionState As New DevExpress.XtraGrid.Columns.GridColumn()
         ' CenterColumn is applied to every visible column, including the pin and books columns
         ' created later.
-        VelratoGridAlignment.CenterColumn(colFunctionGranted)
-        VelratoGridAlignment.CenterColumn(colFunctionCaption)
-        VelratoGridAlignment.CenterColumn(colFunctionArea)
-        VelratoGridAlignment.CenterColumn(colFunctionState)
+        SilaGridAlignment.CenterColumn(colFunctionGranted)
+        SilaGridAlignment.CenterColumn(colFunctionCaption)
+        SilaGridAlignment.CenterColumn(colFunctionArea)
+        SilaGridAlignment.CenterColumn(colFunctionState)
         ' Only PermissionWorkbench has its layout suspended; the inner tables lay out as controls
         ' are added. The BeginInit calls are closed in reverse order at the end.
         Me.PermissionWorkbench.SuspendLayout()
@@ -257,7 +257,7 @@ Partial Class FrmSecurity
         Dim colFunctionHomePin As New DevExpress.XtraGrid.Columns.GridColumn() With {.Name = "colGroupHomePin", .Caption = "تثبيت بالرئيسية", .FieldName = "Pinned", .Visible = True, .VisibleIndex = 3, .Width = 105, .ColumnEdit = checkEditPinHome}
         colFunctionHomePin.OptionsColumn.FixedWidth = True
         Me.PermissionFunctionsView.Columns.Add(colFunctionHomePin)
-        VelratoGridAlignment.CenterColumn(colFunctionHomePin)
+        SilaGridAlignment.CenterColumn(colFunctionHomePin)
 
         Me.PermissionBooksEditor.TextEditStyle = DevExpress.XtraEditors.Controls.TextEditStyles.HideTextEditor
         ' A new RepositoryItemButtonEdit already holds one default button, and that button is
@@ -272,7 +272,7 @@ Partial Class FrmSecurity
         ' ShowAlways draws the books button on every row, not only on the focused cell.
         colFunctionBooks.ShowButtonMode = DevExpress.XtraGrid.Views.Base.ShowButtonModeEnum.ShowAlways
         Me.PermissionFunctionsView.Columns.Add(colFunctionBooks)
-        VelratoGridAlignment.CenterColumn(colFunctionBooks)
+        SilaGridAlignment.CenterColumn(colFunctionBooks)
         ' Books and pin were both given VisibleIndex 3, so the pin is moved to 4 last. The final
         ' visible order is Granted 0, Caption 1, State 2, BookSummary 3, Pinned 4; Area stays
         ' hidden.

@@ -62,9 +62,9 @@ Partial Public Class FrmSecurity
         BtnGrantBranchSheets = New DevExpress.XtraEditors.SimpleButton
         SheetStatus = New DevExpress.XtraEditors.LabelControl
         colSheetAssigned = New DevExpress.XtraGrid.Columns.GridColumn
-        VelratoGridAlignment.CenterColumn(colSheetAssigned)
+        SilaGridAlignment.CenterColumn(colSheetAssigned)
         colSheetBranch = New DevExpress.XtraGrid.Columns.GridColumn
-        VelratoGridAlignment.CenterColumn(colSheetBranch)
+        SilaGridAlignment.CenterColumn(colSheetBranch)
         SheetAssignedEditor = New DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit
         Dim layout As New Windows.Forms.TableLayoutPanel
 

@@ -159,7 +159,7 @@ Partial Public Class FrmSmartImport
                 ' custom summary handler. It is shown with three decimals.
                 If definition.SummarySum Then column.Summary.Add(New DevExpress.XtraGrid.GridColumnSummaryItem(SummaryItemType.Custom, column.FieldName, "{0:n3}"))
                 GridView1.Columns.Add(column)
-                VelratoGridAlignment.CenterColumn(column)
+                SilaGridAlignment.CenterColumn(column)
             Next
             ApplyColumnOrder()
         Finally

@@ -141,7 +141,7 @@ Partial Public Class FrmTree
 								testIQColumn.OptionsColumn.Printable = treeColumn.OptionsColumn.Printable
 								chartPrintTable.Columns.Add(testIQColumn)
 
-								VelratoGridAlignment.CenterColumn(testIQColumn)
+								SilaGridAlignment.CenterColumn(testIQColumn)
 							Next
 							' Lists distinct positive TreeIDs. Every one of them must have a
 							' balance for the column to print.

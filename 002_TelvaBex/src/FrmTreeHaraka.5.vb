@@ -178,7 +178,7 @@ Partial Public Class FrmTreeHaraka
             colPayChannelName.AppearanceHeader.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
             colPayChannelName.AppearanceCell.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Center
             GridView1.Columns.Add(colPayChannelName)
-            VelratoGridAlignment.CenterColumn(colPayChannelName)
+            SilaGridAlignment.CenterColumn(colPayChannelName)
         End If
     End Sub
 

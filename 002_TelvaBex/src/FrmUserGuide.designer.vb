@@ -40,7 +40,7 @@ Partial Class FrmUserGuide
         Me.SearchBox = New DevExpress.XtraEditors.TextEdit()
         Me.TopicTree = New DevExpress.XtraTreeList.TreeList()
         Me.colTitle = New DevExpress.XtraTreeList.Columns.TreeListColumn()
-        VelratoGridAlignment.CenterColumn(Me.colTitle)
+        SilaGridAlignment.CenterColumn(Me.colTitle)
         Me.GuideBrowser = New System.Windows.Forms.WebBrowser()
         Me.BtnOpen = New DevExpress.XtraEditors.SimpleButton()
         Me.BtnPrint = New DevExpress.XtraEditors.SimpleButton()

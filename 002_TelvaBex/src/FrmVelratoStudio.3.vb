@@ -190,7 +190,7 @@ Partial Public Class FrmVelratoStudio
                     hasTotals = True
                 End If
             Next
-            VelratoGridAlignment.CenterAllColumns(ResultView)
+            SilaGridAlignment.CenterAllColumns(ResultView)
             ResultView.OptionsView.ShowFooter = hasTotals
             ' Up to 8 columns share the view width. With more, each column is best-fitted over at
             ' most ChartRowCap rows to bound the measuring cost.

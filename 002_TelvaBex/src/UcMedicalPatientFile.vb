@@ -531,7 +531,7 @@ Public Class UcMedicalPatientFile
         column.Width = width
         column.MinWidth = 80
         column.OptionsColumn.AllowEdit = False
-        VelratoGridAlignment.CenterColumn(column)
+        SilaGridAlignment.CenterColumn(column)
     End Sub
 
     Private Shared Sub ConfigureCommand(button As DevExpress.XtraEditors.SimpleButton, name As String, caption As String, hint As String, iconKey As String, resources As System.ComponentModel.ComponentResourceManager)

@@ -136,7 +136,7 @@ Partial Class UcVelratoAttachments
         Dim descriptionColumn = New DevExpress.XtraGrid.Columns.GridColumn() With {.FieldName = "TileDescription"}
         Dim imageColumn = New DevExpress.XtraGrid.Columns.GridColumn() With {.FieldName = "Thumbnail"}
         Tiles.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {primaryColumn, descriptionColumn, imageColumn})
-        VelratoGridAlignment.CenterAllColumns(Tiles)
+        SilaGridAlignment.CenterAllColumns(Tiles)
         Tiles.ColumnSet.TextColumn = primaryColumn
         Tiles.ColumnSet.DescriptionColumn = descriptionColumn
         Tiles.ColumnSet.LargeImageColumn = imageColumn

@@ -631,7 +631,7 @@ Friend Class VelratoAccountEditorForm
             TreeList1.OptionsLayout.LayoutVersion = CardLayoutVersion
             ApplyCardColumns(True)
         End If
-        VelratoGridAlignment.CenterAllColumns(TreeList1)
+        SilaGridAlignment.CenterAllColumns(TreeList1)
         For Each col As TreeListColumn In TreeList1.Columns
             col.AppearanceCell.TextOptions.VAlignment = VertAlignment.Center
             col.AppearanceHeader.TextOptions.VAlignment = VertAlignment.Center
@@ -696,7 +696,7 @@ Friend Class VelratoAccountEditorForm
         Dim newLayout As Boolean = _cardLayoutIsOld
         _cardLayoutIsOld = False
         ApplyCardColumns(newLayout)
-        VelratoGridAlignment.CenterAllColumns(TreeList1)
+        SilaGridAlignment.CenterAllColumns(TreeList1)
     End Sub
 
     Private Shared Sub SetDefaultColumn(column As TreeListColumn, index As Integer, minimum As Integer, width As Integer)

@@ -783,7 +783,7 @@ Public NotInheritable Class VelratoManufacturingProductsGridUi
 
     Private Sub AddColumn(field As String, caption As String, width As Integer, Optional format As String = Nothing, Optional editable As Boolean = False)
         Dim column = _view.Columns.AddVisible(field, caption)
-        VelratoGridAlignment.CenterColumn(column)
+        SilaGridAlignment.CenterColumn(column)
         column.Width = width
         ' The minimum starts equal to the declared width, so columns cannot be shrunk below their
         ' design size.
